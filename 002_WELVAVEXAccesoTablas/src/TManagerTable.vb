@@ -1,0 +1,102 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports WELVAVEX.AccesoDatos
+Imports System.Security.Cryptography
+Imports System.Text
+Namespace WELVAVEX.AccesoTablas
+Public MustInherit Class TManagerTable
+
+    Protected _MsgError As String
+    Protected _Data As DataSet = New DataSet
+    Protected _Eof As Boolean
+    Protected _Transaccion As TTransaction
+    'Constantes para AES
+    Private Const Valor_Llave_AES As String = "<AES_KEY_PLACEHOLDER>"
+
+    Protected MustOverride Function GetNext_Identity() As Long
+
+    Protected MustOverride Sub Record_Load()
+    Public MustOverride Function Insert() As Boolean
+    Public MustOverride Function Remove() As Boolean
+    Public MustOverride Function Modify() As Boolean
+    Public MustOverride Function ListKey() As Boolean
+    Public MustOverride Function List(Param As ParamFilter) As Boolean
+
+    Public Sub New(ByVal pConexion As Acceso_Generico)
+        _MsgError = ""
+        _Transaccion = New TTransaction(pConexion)
+    End Sub
+    Public ReadOnly Property MSG_Error() As String
+        Get
+            Return _MsgError
+        End Get
+    End Property
+
+    Public ReadOnly Property Eof() As Boolean
+        Get
+            Return _Eof
+        End Get
+    End Property
+
+    Public Property Data() As DataSet
+        Get
+            Return _Data
+        End Get
+
+        Set(ByVal value As DataSet)
+            _Data = value
+        End Set
+    End Property
+
+    Public Overridable Sub Clear()
+        _Data.Tables.Clear()
+    End Sub
+
+    Public Function EncriptarAES(ByVal Datos As String) As String
+        Dim _Reijndael As New RijndaelManaged
+        Dim _Hash_MD5 As New MD5CryptoServiceProvider
+        Dim _Crypto_Tranformado As ICryptoTransform
+        Try
+            Dim key(31) As Byte
+            Dim Valor_Hash() As Byte = _Hash_MD5.ComputeHash(Encoding.ASCII.GetBytes(Valor_Llave_AES))
+            Array.Copy(Valor_Hash, 0, key, 0, 16)
+            Array.Copy(Valor_Hash, 0, key, 15, 16)
+            _Reijndael.Key = key
+            _Reijndael.Mode = CipherMode.ECB
+            _Crypto_Tranformado = _Reijndael.CreateEncryptor
+            Dim buffer As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(Datos)
+            Dim Buffer_Encriptado As String = Convert.ToBase64String(_Crypto_Tranformado.TransformFinalBlock(buffer, 0, buffer.Length))
+
+            Return Buffer_Encriptado
+        Catch ex As Exception
+            Throw
+        End Try
+
+    End Function
+
+    Public Function DesEncriptarStringAES(ByVal pValor_Desencriptar As String) As String
+        Dim _Reijndael As New RijndaelManaged
+        Dim _Hash_MD5 As New MD5CryptoServiceProvider
+        Dim _Crypto_Tranformado As ICryptoTransform
+        Try
+            Dim key(31) As Byte
+            Dim Valor_Hash() As Byte = _Hash_MD5.ComputeHash(Encoding.ASCII.GetBytes(Valor_Llave_AES))
+
+            Array.Copy(Valor_Hash, 0, key, 0, 16)
+            Array.Copy(Valor_Hash, 0, key, 15, 16)
+            _Reijndael.Key = key
+            _Reijndael.Mode = CipherMode.ECB
+            _Crypto_Tranformado = _Reijndael.CreateDecryptor
+
+            Dim buffer As Byte() = Convert.FromBase64String(pValor_Desencriptar)
+            Dim Buffer_Desencriptado As String = _
+            System.Text.ASCIIEncoding.ASCII.GetString(_Crypto_Tranformado.TransformFinalBlock(buffer, 0, buffer.Length))
+
+            Return Buffer_Desencriptado
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+
+End Class
+End Namespace

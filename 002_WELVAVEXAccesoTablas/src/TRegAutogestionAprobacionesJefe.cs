@@ -1,0 +1,35 @@
+using System;
+
+namespace WELVAVEX.AccesoTablas
+{
+    /// <summary>
+    /// Approval step recorded by a supervisor; same fields as TRegAutogestionAprobaciones.
+    /// </summary>
+    public class TRegAutogestionAprobacionesJefe
+    {
+        public int Gestion_id { get; set; }
+        public int Empresa { get; set; }
+        public int Empleado { get; set; }
+        public string Gestion_Comentario { get; set; }
+        public string Gestion_Estado { get; set; }
+        public DateTime Gestion_Fecha { get; set; }
+        public string EmpleadoNombre { get; set; }
+        public string MsgError { get; set; }
+        /// <summary>
+        /// Not set by the constructor; it starts at 0 as every decimal does.
+        /// </summary>
+        public decimal DiasVacacionesPendientesRH { get; set; }
+        public TRegAutogestionAprobacionesJefe()
+        {
+            Gestion_id = 0;
+            Empresa = 0;
+            Empleado = 0;
+            Gestion_Comentario = "";
+            Gestion_Estado = "";
+            // 1900-01-01 means "no approval date yet".
+            Gestion_Fecha = new DateTime(1900, 1, 1);
+            EmpleadoNombre = "";
+            MsgError = "";
+        }
+    }
+}

@@ -1,0 +1,57 @@
+Imports System
+Imports System.Data.SqlClient
+
+Imports WELVAVEX.AccesoDatos
+
+Namespace WELVAVEX.AccesoTablas
+
+''' <summary>
+''' Holds a table name and a Long consecutive number. Initialize sets them to "" and 0.
+''' </summary>
+Public Class TRegBitTablaBorrar
+
+#Region " Atributos "
+
+    Private _Tabla_Nombre As String
+    Private _Consecutivo As Long
+
+
+#End Region
+
+#Region " Propiedades "
+
+    Public Property Tabla_Nombre() As String
+        Get
+            Return _Tabla_Nombre
+        End Get
+        Set(ByVal valor As String)
+            _Tabla_Nombre = valor
+        End Set
+    End Property
+
+    Public Property Consecutivo() As Long
+        Get
+            Return _Consecutivo
+        End Get
+        Set(ByVal valor As Long)
+            _Consecutivo = valor
+        End Set
+    End Property
+
+
+#End Region
+
+#Region " Funciones Publicas "
+
+    Public Sub Initialize()
+
+        _Tabla_Nombre = ""
+        _Consecutivo = 0
+
+    End Sub
+
+#End Region
+
+End Class
+
+End Namespace

@@ -1,0 +1,92 @@
+Namespace WELVAVEX.AccesoTablas
+''' <summary>
+''' Ties a volume promotion to a branch, with an active flag, a sequence number and an update date.
+''' </summary>
+Public Class TRegPromoVolumenSucursal
+    ' [ Private Members ]
+    Private _Emp_Id             As Integer
+    Private _Promocion_Id       As Integer
+    Private _Sucursal_Id        As Integer
+    Private _Fecha_Actualizacion As DateTime
+    Private _Consecutivo        As Integer
+    Private _Activo             As Boolean
+
+
+    ' [ Constructors ]
+    Public Sub New()
+
+    End Sub
+
+    ' [ Properties ]
+    Public Property Emp_Id() As Integer
+        Get
+            Return _Emp_Id
+        End Get
+        Set(ByVal value As Integer)
+            _Emp_Id = value
+        End Set
+    End Property
+
+    Public Property Promocion_Id() As Integer
+        Get
+            Return _Promocion_Id
+        End Get
+        Set(ByVal value As Integer)
+            _Promocion_Id = value
+        End Set
+    End Property
+
+    Public Property Sucursal_Id() As Integer
+        Get
+            Return _Sucursal_Id
+        End Get
+        Set(ByVal value As Integer)
+            _Sucursal_Id = value
+        End Set
+    End Property
+
+    Public Property Fecha_Actualizacion() As DateTime
+        Get
+            Return _Fecha_Actualizacion
+        End Get
+        Set(ByVal value As DateTime)
+            _Fecha_Actualizacion = value
+        End Set
+    End Property
+
+    Public Property Consecutivo() As Integer
+        Get
+            Return _Consecutivo
+        End Get
+        Set(ByVal value As Integer)
+            _Consecutivo = value
+        End Set
+    End Property
+
+    Public Property Activo() As Boolean
+        Get
+            Return _Activo
+        End Get
+        Set(ByVal value As Boolean)
+            _Activo = value
+        End Set
+    End Property
+    ' [ Methods ]
+
+    '  Initialize: Initializes the record object.
+    Sub Initialize()
+        _Emp_Id             = Nothing
+        _Promocion_Id       = Nothing
+        _Sucursal_Id        = Nothing
+        _Consecutivo        = Nothing
+        ' Nothing on a Boolean stores False, so a reset row is inactive.
+        _Activo             = Nothing
+
+        ' Converted from text under the current culture to 1 January 1900. A new object holds
+        ' DateTime.MinValue here until Initialize is called.
+        _Fecha_Actualizacion = CType("1900/01/01", Date)
+
+    End Sub ' Initialize
+
+End Class
+End Namespace

@@ -1,0 +1,111 @@
+Public Class TInsert
+    Inherits TModify
+    Protected _InsertInto As New ArrayList
+    Public Sub New(ByVal pConexion As Acceso_Generico)
+        MyBase.New(pConexion)
+    End Sub
+
+
+    Public Overrides Sub Clear()
+        MyBase.Clear()
+        _InsertInto.Clear()
+    End Sub
+
+    Public Overridable Sub Into(ByVal pCampo As String, ByVal Exp As TExpSimples)
+        _InsertInto.Add(New TInto(pCampo, Exp))
+    End Sub
+
+    Public Overrides Sub Genere_Query()
+        Dim Rta As Boolean = True
+        Dim _From As String = Genere_From()
+        Dim _select As String = ""
+        Dim _Values As String = ""
+        Dim expresion As TInto
+        If _From.Trim = "" Then
+
+            For Each expresion In _InsertInto
+                If Rta Then
+                    _select = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
+                    _Values = " Values" & vbCr & "( " & expresion.Exp(_BD)
+                    Rta = False
+                Else
+                    _select = _select & ", " & expresion.Campo
+                    _Values = _Values & "," & expresion.Exp(_BD)
+                End If
+
+
+            Next
+
+            _Sql = _select & " )" & vbCr & _Values & " )"
+        Else
+            For Each expresion In _InsertInto
+                If Rta Then
+                    _select = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
+                    _Values = " (Select " & expresion.exp(_BD)
+                    Rta = False
+                Else
+                    _select = _select & ", " & expresion.Campo
+                    _Values = _Values & "," & expresion.Exp(_BD)
+                End If
+
+            Next
+            _Sql = _select & " )" & " " & vbCr & _Values & vbCr & _From & Genere_Where() & Genere_Exists() & Genere_groupBy() & Genere_having() & " ) "
+
+        End If
+    End Sub
+
+End Class
+
+Public Class TModify
+    Inherits TStandarQuery
+
+    Protected _Table As String = ""
+    Public WriteOnly Property Table() As String
+        Set(ByVal value As String)
+            _Table = value
+        End Set
+    End Property
+    Protected _RowAfected As Integer
+
+    Public ReadOnly Property RowAfected() As Integer
+        Get
+            Return _RowAfected
+        End Get
+    End Property
+
+    Public Sub New(ByVal pConexion As Acceso_Generico)
+        MyBase.New(pConexion)
+    End Sub
+    Public Overridable function Execute() As boolean
+        Try
+
+            Genere_Query()
+            If _Conexion.Ejecutar(_Sql) Then
+                _RowAfected = _Conexion.RowAfected
+                Return true
+            End If
+            _RowAfected = 0
+            _MsgError = _Conexion.ErrorDB
+            Return false
+        Catch ex As Exception
+            _MsgError = ex.Message
+            Return false
+        End Try
+    End Function
+    Public Function ExecuteImagen(ByVal pArchivo As Byte()) As Boolean
+        Try
+
+            Genere_Query()
+            If _Conexion.EjecutarImagen(_Sql, pArchivo) Then
+                _RowAfected = _Conexion.RowAfected
+                Return True
+            End If
+            _RowAfected = 0
+            _MsgError = _Conexion.ErrorDB
+            Return False
+        Catch ex As Exception
+            _MsgError = ex.Message
+            Return False
+        End Try
+    End Function
+End Class

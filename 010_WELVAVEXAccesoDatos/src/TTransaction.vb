@@ -1,0 +1,132 @@
+Imports Microsoft.Win32
+''' <summary>
+''' The constructor matches pSystem to these member names as text, and the registry fallback uses
+''' the same text as a subkey name, so renaming a member breaks both.
+''' </summary>
+Public Enum GalvoVel
+    LDGENERAL = 0
+    LDOPERACION = 1
+    LDFAS = 2
+    LDCISC = 3
+    LDSINC = 4
+    LDSINCRONIZA = 5
+    LDRECURSOS = 6
+    LDFASCATALOGO = 7
+    LDLEALTAD = 8
+    LDECOMMERCE = 9
+    LDDASHBOARD = 10
+    LDFACTURAELECTRONICA = 11
+    LDCHATBOT = 12
+    LDINTERFAZCEDI = 13
+    LDINTERFAZCEDI_ORACLE = 14
+End Enum
+Public Class TTransaction
+    Protected _Conexion As Acceso_Generico
+    Protected _TypeBD As TipoBaseDatos
+
+    Protected _ConexionStr As String
+
+    Public ReadOnly Property Conexion() As Acceso_Generico
+        Get
+            Return Me._Conexion
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Only the CEDI systems use pConexionStr. A name with no case here, such as LDCISC, leaves the
+    ''' string Nothing, which Trim makes ""; that, like an empty setting, falls through to the
+    ''' registry.
+    ''' </summary>
+    Sub New(ByVal pSystem As String, Optional pConexionStr As String = "")
+        Select Case pSystem
+            Case GalvoVel.LDOPERACION.ToString
+                Me._ConexionStr = My.Settings.LDOPERACION
+            Case GalvoVel.LDGENERAL.ToString
+                Me._ConexionStr = My.Settings.LDGENERAL
+            Case GalvoVel.LDFAS.ToString
+                Me._ConexionStr = My.Settings.LDFAS
+            Case GalvoVel.LDFASCATALOGO.ToString
+                Me._ConexionStr = My.Settings.LDFASCATALOGO
+            Case GalvoVel.LDECOMMERCE.ToString
+                Me._ConexionStr = My.Settings.LDECOMMERCE
+            Case GalvoVel.LDLEALTAD.ToString
+                Me._ConexionStr = My.Settings.LDLEALTAD
+            Case GalvoVel.LDDASHBOARD.ToString
+                Me._ConexionStr = My.Settings.LDDASHBOARD
+            Case GalvoVel.LDFACTURAELECTRONICA.ToString
+                Me._ConexionStr = My.Settings.LDFACTURAELECTRONICA
+            Case GalvoVel.LDCHATBOT.ToString
+                Me._ConexionStr = My.Settings.LDCHATBOT
+            Case GalvoVel.LDINTERFAZCEDI.ToString
+                Me._ConexionStr = pConexionStr
+            Case GalvoVel.LDINTERFAZCEDI_ORACLE.ToString
+                Me._ConexionStr = pConexionStr
+        End Select
+
+        If Trim(Me._ConexionStr) <> String.Empty Then
+
+            ' Only LDINTERFAZCEDI_ORACLE yields Oracle here; systems read from settings are always
+            ' SQL Server.
+            If pSystem = GalvoVel.LDINTERFAZCEDI_ORACLE.ToString Then
+                Me._TypeBD = TipoBaseDatos.ORACLE
+                Me._Conexion = New Acceso_ORACLE(_ConexionStr, _TypeBD)
+            Else
+
+                Me._TypeBD = TipoBaseDatos.MSSQL
+                Me._Conexion = New Acceso_MSSQLServer(_ConexionStr, _TypeBD)
+            End If
+
+            Me._Conexion.MantenerConexionAbierta = True
+        Else
+            Me.CargarConnRegEdit(pSystem)
+        End If
+    End Sub
+
+    Public Sub CargarConnRegEdit(ByVal pSystem As String)
+        Dim _key As RegistryKey = Registry.LocalMachine
+
+        ' OpenSubKey returns Nothing for an absent key, so any missing level throws
+        ' NullReferenceException on the next line.
+        _key = _key.OpenSubKey("Software")
+        _key = _key.OpenSubKey("CyvoDor")
+        _key = _key.OpenSubKey("Config")
+        _key = _key.OpenSubKey(pSystem)
+
+        Me._ConexionStr = CStr(_key.GetValue("Conexion"))
+        ' Tipo is compared case-insensitively with "MSSQL"; any other text selects Oracle.
+        If _key.GetValue("Tipo").ToString.ToUpper = TipoBaseDatos.MSSQL.ToString.ToUpper Then
+            Me._TypeBD = TipoBaseDatos.MSSQL
+            Me._Conexion = New Acceso_MSSQLServer(_ConexionStr, _TypeBD)
+        Else
+            Me._TypeBD = TipoBaseDatos.ORACLE
+            Me._Conexion = New Acceso_ORACLE(_ConexionStr, _TypeBD)
+        End If
+
+        Me._Conexion.MantenerConexionAbierta = True
+    End Sub
+
+    ''' <summary>
+    ''' _TypeBD is not set here and stays at its default 0, which is MSSQL.
+    ''' </summary>
+    Sub New(ByVal pConexion As Acceso_Generico)
+        Me._Conexion = pConexion
+        Me._Conexion.MantenerConexionAbierta = True
+    End Sub
+
+    Sub New()
+        Me._Conexion = Rutinas.CrearObjetoConexion
+        Me._Conexion.MantenerConexionAbierta = True
+    End Sub
+
+    Public Sub BeginTransaction()
+        Me._Conexion.BeginTransaction()
+    End Sub
+
+    Public Sub Commit()
+        Me._Conexion.Commit()
+    End Sub
+
+    Public Sub RollBack()
+        Me._Conexion.RollBack()
+    End Sub
+End Class

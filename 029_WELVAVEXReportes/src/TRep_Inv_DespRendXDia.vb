@@ -1,0 +1,40 @@
+Imports System.Data
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+
+Public Class TRep_Inv_DespRendXDia
+    Inherits TReporteBase
+    Public Sub New(ByVal pParamRep As TParamRep)
+        MyBase.New(pParamRep, "Ds_Despacho")
+    End Sub
+
+    ''' <summary>
+    ''' Performance per day for one employee, across the chosen date range.
+    ''' </summary>
+    Protected Overrides Sub Generar_Query()
+        _Query = Nothing
+        _Union = Nothing
+        _Store_Procedure.ResultData = True
+
+        Dim SpRendimiento As New TStoreProcedure(_Transaccion.Conexion)
+        _Store_Procedure.SpName = "Rep_Inv_Desp_RendDiaXEmp"
+
+        '@Empresa bigint, @CEDI TCEDIPK, @Fecha_Inicio DateTime, @Fecha_Fin DateTime, @MINXLINEA Float, @USUARIO bigint
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Usuario), TTipoParamSP.Entrada)
+
+    End Sub
+
+    Protected Overrides Sub LlenarDataSet(Dt As DataTable)
+        If Not IsNothing(Dt) Then
+            ' Name under which the report reads the daily rows.
+            Dt.TableName = "RendDias_X_Emp"
+            _Datos.Tables.Add(Dt)
+        End If
+    End Sub
+
+End Class
