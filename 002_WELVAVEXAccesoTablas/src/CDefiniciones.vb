@@ -117,6 +117,7 @@ Public Enum TParam
     IdyCadena
     NombreExacto = 39
     CodigoExacto
+    Id = Codigo
 End Enum
 
 

@@ -13,14 +13,22 @@ Public MustInherit Class TManagerTable
     'Constantes para AES
     Private Const Valor_Llave_AES As String = "<AES_KEY_PLACEHOLDER>"
 
-    Protected MustOverride Function GetNext_Identity() As Long
+    ' Overridable, not MustOverride: the C# tables declare only the members they use, without override.
+    Protected Overridable Function GetNext_Identity() As Long
+    End Function
 
-    Protected MustOverride Sub Record_Load()
-    Public MustOverride Function Insert() As Boolean
-    Public MustOverride Function Remove() As Boolean
-    Public MustOverride Function Modify() As Boolean
-    Public MustOverride Function ListKey() As Boolean
-    Public MustOverride Function List(Param As ParamFilter) As Boolean
+    Protected Overridable Sub Record_Load()
+    End Sub
+    Public Overridable Function Insert() As Boolean
+    End Function
+    Public Overridable Function Remove() As Boolean
+    End Function
+    Public Overridable Function Modify() As Boolean
+    End Function
+    Public Overridable Function ListKey() As Boolean
+    End Function
+    Public Overridable Function List(Param As ParamFilter) As Boolean
+    End Function
 
     Public Sub New(ByVal pConexion As Acceso_Generico)
         _MsgError = ""
@@ -30,6 +38,16 @@ Public MustInherit Class TManagerTable
         Get
             Return _MsgError
         End Get
+    End Property
+
+    ''' <summary>The same message as MSG_Error, under the name the C# tables read and set.</summary>
+    Public Property MsgError() As String
+        Get
+            Return _MsgError
+        End Get
+        Set(ByVal value As String)
+            _MsgError = value
+        End Set
     End Property
 
     Public ReadOnly Property Eof() As Boolean

@@ -1,3 +1,5 @@
+using WELVAVEX.AccesoDatos;
+
 namespace WELVAVEX.AccesoTablas
 {
     /// <summary>

@@ -205,6 +205,9 @@ Public Class TRegParamSeguridad
     End Property
 
 
+    ''' <summary>Nothing loads it: Parametro_Seguridad has no such column, so it reads False.</summary>
+    Public Property Habilitar_Encriptacion_AES As Boolean
+
     ''' <summary>
     ''' Resets every field and discards anything already set through the properties. Call it before
     ''' loading stored values, not after, or the loaded values are overwritten.

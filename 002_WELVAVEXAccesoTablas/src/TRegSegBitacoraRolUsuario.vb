@@ -85,6 +85,9 @@ Public Class TRegSegBitacoraRolUsuario
         End Set
     End Property
 
+    Public Property Usuario_Nombre As String
+    Public Property Color_Etiqueta As String
+
     ''' <summary>
     ''' This reset assigns through the public properties rather than the fields. The setters only
     ''' store the value now, but any logic added to them will also run here.

@@ -374,6 +374,11 @@ Public Class TRegSegUsuario
         End Set
     End Property
 
+    Public Property Registro_Huella_Obligatorio As Boolean
+    Public Property Usuario_Eliminado As Boolean
+    ''' <summary>Kept as the text "dd/MM/yyyy hh:mm tt" that Record_Load writes.</summary>
+    Public Property Usuario_Fec_Elimina_Huella As String
+
     Public Sub Initialize()
         _Usuario_Id = 0
         _Rol_Id = 0

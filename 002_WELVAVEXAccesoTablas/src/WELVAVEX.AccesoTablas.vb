@@ -10,6 +10,10 @@ Public Enum VersionEstado
     VersionDesactualizada = 3
     VersionIncorrecta = 4
     VersionDEMO = 5
+    ModuloDemoExpirado = VersionDEMO
+    ActualizarVersion = 6
+    ObligatorioActualizarVersion = 7
+    OperacionesPendientes = 8
 End Enum
 
 Public Enum TipoDescuento
@@ -73,6 +77,10 @@ Public Enum TTipoInterfaz
     SAP
     JDE
     MANUAL
+    Ninguna
+    SAP_Interfaz
+    SAP_DI
+    Saint
 End Enum
 
 ''' <summary>
@@ -107,10 +115,11 @@ Public Enum TTipo_Suc
 End Enum
 
 ''' <summary>
-''' Starts at 1, so Cupones_Automaticos is 5. TTipo_Tarjeta uses the same numbers for the matching
+''' Plans start at 1, so Cupones_Automaticos is 5; Ninguno (0) is no plan. TTipo_Tarjeta uses the same numbers for the matching
 ''' card kinds and adds TODAS at 0, which has no plan counterpart.
 ''' </summary>
 Public Enum TTipoPlanMonedero
+    Ninguno = 0
     Monedero = 1
     GiftCard
     Puntos
@@ -554,11 +563,16 @@ Public Enum TipoOperacionFile
     tDown = 1
     tDelete = 2
     tEqual = 3
+    actualizar = tUP
+    eliminar = tDelete
+    sinCambios = tEqual
 End Enum
 
 Public Enum TipoOperacionPrioridad
     tLow = 0
     tHigh = 1
+    Ninguna = tLow
+    Alta = tHigh
 End Enum
 
 Public Enum TTipoRecibo
@@ -581,6 +595,9 @@ Public Enum TTipo_Unidad_Medida
     UM_Volumen = 4
     UM_Superficie = 5
     UM_Temperatura = 6
+    ' Names the callers use for the same measures.
+    Peso = UM_Peso
+    Volumen = UM_Volumen
 End Enum
 
 Public Enum TTipo_Operacion

@@ -1,5 +1,5 @@
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 ''' <summary>
 ''' Holds one kiosk's settings as a record and maps them to name/value rows in Parametro_Kiosco,

@@ -1,6 +1,6 @@
 Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 Imports System.Security.Cryptography
 Imports System.Text
 
@@ -144,14 +144,14 @@ Public Class TParametrosCadena
                 Load = True
             Else
 
-                LD.MENSAJES.Metodos.Save_Msg(Me, w_Query.MSG_Error, "Load")
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, w_Query.MSG_Error, "Load")
                 _MsgError = w_Query.MSG_Error
                 Load = False
             End If
 
         Catch ex As Exception
 
-            LD.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
         End Try
@@ -269,7 +269,7 @@ Public Class TParametrosCadena
 
         Catch ex As Exception
 
-            LD.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             _Transaccion.RollBack()
             Return False
@@ -318,7 +318,7 @@ Public Class TParametrosCadena
 
         Catch ex As Exception
 
-            LD.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             _Transaccion.RollBack()
             Return False
@@ -415,7 +415,7 @@ Public Class TParametrosCadena
 
         Catch ex As Exception
 
-            LD.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Devuelve_Direccion_Completa")
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Devuelve_Direccion_Completa")
             _MsgError = ex.Message
             Return ""
         End Try
@@ -440,7 +440,7 @@ Public Class TParametrosCadena
             End If
         Else
 
-            LD.MENSAJES.Metodos.Save_Msg(Me, w_Query.MSG_Error, "ParametroValor")
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, w_Query.MSG_Error, "ParametroValor")
             _MsgError = w_Query.MSG_Error
         End If
 

@@ -507,7 +507,7 @@ Public Class TParametrosEmpresa
         _Param.ABC_Meses = 0
         _Param.ABC_Tipo = 1
 
-        _Param.Tipo_Costeo = TipoCosteo.Costo_Ponderado
+        _Param.Tipo_Costeo = TipoCosteo.CostoPromedio
         _Param.Codigo_Interno = False
         _Param.Costo_X_Sucursal = False
 

@@ -1,5 +1,5 @@
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 ''' <summary>
 ''' Keeps the two file-handling module names in Proceso_Parametros and rewrites the process

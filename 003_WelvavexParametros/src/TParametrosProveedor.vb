@@ -1,5 +1,5 @@
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 ''' <summary>
 ''' Keeps cost-variation tolerances and the bonus tax basis per company and supplier in

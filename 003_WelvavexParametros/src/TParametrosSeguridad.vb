@@ -62,14 +62,14 @@ Public Class TParametrosSeguridad
                 If .Execute() Then
                     Return True
                 Else
-                    LD.MENSAJES.Save_Msg(Me, oInsert.MSG_Error, "Insert")
+                    WELVAVEX.MENSAJES.Save_Msg(Me, oInsert.MSG_Error, "Insert")
                     Me._MsgError = oInsert.MSG_Error
                     Return False
                 End If
             End With
 
         Catch ex As Exception
-            LD.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
         End Try
@@ -122,14 +122,14 @@ Public Class TParametrosSeguridad
                     End If
 
                 Else
-                    LD.MENSAJES.Save_Msg(Me, Update.MSG_Error, "Modify")
+                    WELVAVEX.MENSAJES.Save_Msg(Me, Update.MSG_Error, "Modify")
                     Me._MsgError = Update.MSG_Error
                     Return False
                 End If
             End With
 
         Catch ex As Exception
-            LD.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
         End Try
@@ -149,14 +149,14 @@ Public Class TParametrosSeguridad
                 If .Execute Then
                     Return True
                 Else
-                    LD.MENSAJES.Save_Msg(Me, [Delete].MSG_Error, "Delete")
+                    WELVAVEX.MENSAJES.Save_Msg(Me, [Delete].MSG_Error, "Delete")
                     Me._MsgError = [Delete].MSG_Error
                     Return False
                 End If
             End With
 
         Catch ex As Exception
-            LD.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
         End Try
@@ -217,7 +217,7 @@ Public Class TParametrosSeguridad
                     End If
 
                 Else
-                    LD.MENSAJES.Save_Msg(Me, .MSG_Error, "ListKey")
+                    WELVAVEX.MENSAJES.Save_Msg(Me, .MSG_Error, "ListKey")
                     _MsgError = .MSG_Error
                     Return False
                 End If
@@ -225,7 +225,7 @@ Public Class TParametrosSeguridad
             End With
 
         Catch ex As Exception
-            LD.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
         End Try
@@ -273,7 +273,7 @@ Public Class TParametrosSeguridad
                     Return True
 
                 Else
-                    LD.MENSAJES.Save_Msg(Me, .MSG_Error, "List")
+                    WELVAVEX.MENSAJES.Save_Msg(Me, .MSG_Error, "List")
                     _MsgError = .MSG_Error
                     Return False
                 End If
@@ -281,7 +281,7 @@ Public Class TParametrosSeguridad
             End With
 
         Catch ex As Exception
-            LD.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
         End Try

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 Imports Oracle.DataAccess.Client
 
 Public Class TParametrosSucursal
@@ -635,7 +635,7 @@ Public Class TParametrosSucursal
 
                 Me._Param.Dias_Vencimiento_Apartado = 60
                 Me._Param.Plazo_Dias_Extension_Apto = 0
-                Me._Param.Politica_Existencia_Apartado = ManejoExistenciaApartado.SinRestriccion
+                Me._Param.Politica_Existencia_Apartado = ManejoExistenciaApartado.Ninguno
                 Me._Param.Fecha_Vencimiento_Apartado = Now
                 Me._Param.Pagos_Apartados = "123"
                 Me._Param.Bodega_Facturacion = 1
@@ -658,7 +658,7 @@ Public Class TParametrosSucursal
                 Me._Param.Mostrar_Sugerido = True
                 Me._Param.NotasCreditoDeOtrasSucursales = False
                 Me._Param.EsPorcentaje_AbonoInicial = True
-                Me._Param.Documento_Default = TTipoDoc.FacturaContado
+                Me._Param.Documento_Default = TTipoDoc.Factura_Contado
                 Me._Param.Vendedor_Default = 1
                 Me._Param.VentaBajoCosto = False
                 Me._Param.Corte_Picking_Detalle = "A1"
@@ -1152,7 +1152,7 @@ Public Class TParametrosSucursal
             Else
                 Me._Param.Dias_Vencimiento_Apartado = 60
                 Me._Param.Plazo_Dias_Extension_Apto = 0
-                Me._Param.Politica_Existencia_Apartado = ManejoExistenciaApartado.SinRestriccion
+                Me._Param.Politica_Existencia_Apartado = ManejoExistenciaApartado.Ninguno
                 Me._Param.Fecha_Vencimiento_Apartado = Now
                 Me._Param.Pagos_Apartados = "123"
                 Me._Param.Bodega_Facturacion = 1
@@ -1175,7 +1175,7 @@ Public Class TParametrosSucursal
                 Me._Param.Mostrar_Sugerido = True
                 Me._Param.NotasCreditoDeOtrasSucursales = False
                 Me._Param.EsPorcentaje_AbonoInicial = True
-                Me._Param.Documento_Default = TTipoDoc.FacturaContado
+                Me._Param.Documento_Default = TTipoDoc.Factura_Contado
                 Me._Param.Vendedor_Default = 1
                 Me._Param.VentaBajoCosto = False
                 Me._Param.Corte_Picking_Detalle = "A1"

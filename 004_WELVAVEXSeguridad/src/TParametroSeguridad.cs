@@ -3,8 +3,8 @@ using System.Collections.Generic;
 using System.Data;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.AccesoDatos;
-using LD.Mensajes;
-using static LD.Mensajes.Metodos;
+using WELVAVEX.Mensajes;
+using static WELVAVEX.Mensajes.Metodos;
 
 namespace WELVAVEX.Seguridad
 {

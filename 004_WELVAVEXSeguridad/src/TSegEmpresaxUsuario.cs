@@ -2,9 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Data;
-using LD.Mensajes;
+using WELVAVEX.Mensajes;
 using WELVAVEX.AccesoTablas;
-using LD.Parametros;
+using WELVAVEX.AccesoDatos;
+using Welvavex.Parametros;
 
 namespace WELVAVEX.Seguridad
 {

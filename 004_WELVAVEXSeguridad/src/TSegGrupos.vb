@@ -163,7 +163,7 @@ Namespace WELVAVEX.Seguridad
 
                 ' Filter types other than CodigoInterno and Nombre add no filter and list every
                 ' group.
-                If Param.TipoFiltro = TParam.CodigoInterno Then
+                If Param.TipoFiltro = TParam.Codigo Then
                     sql.Where(New TField("A", "Grupo_Id"), Nothing, New TValue(Param.Id))
                 Else
                     If Param.TipoFiltro = TParam.Nombre Then

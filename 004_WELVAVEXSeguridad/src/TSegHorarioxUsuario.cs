@@ -1,8 +1,9 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using LD.Mensajes;
+using WELVAVEX.Mensajes;
 using WELVAVEX.AccesoTablas;
+using WELVAVEX.AccesoDatos;
 
 namespace WELVAVEX.Seguridad
 {

@@ -1,4 +1,5 @@
 Imports System.Runtime.InteropServices
+Imports Fingerprint.UF300
 
 Namespace WELVAVEX.Seguridad
     ''' <summary>
@@ -15,10 +16,6 @@ Namespace WELVAVEX.Seguridad
 
         Private _HandleToInt32 As Int32
 
-        Public Declare Function EnrollUser Lib "uf300.dll" (ByVal Template As IntPtr, ByVal ImagePath As IntPtr, ByVal GuideMessage As IntPtr, ByVal hOwner As Int32, ByVal x1 As Int32, ByVal y1 As Int32, ByVal x2 As Int32, ByVal y2 As Int32, ByVal core As Int32) As Int32
-        Public Declare Function CaptureFP Lib "uf300.dll" (ByVal hOwner As Int32, ByVal x1 As Int32, ByVal y1 As Int32, ByVal x2 As Int32, ByVal y2 As Int32, ByVal Core As Int32) As Int32
-        Public Declare Function VerifyTemplates Lib "uf300.dll" (ByVal Templates As IntPtr, ByVal NumTemplates As Int32, ByVal SecLevel As Int32, ByVal hOwner As Int32, ByVal x1 As Int32, ByVal y1 As Int32, ByVal x2 As Int32, ByVal y2 As Int32, ByVal Core As Int32) As Int32
-        Public Declare Function ISReaderAttached Lib "uf300.dll" () As Int32
 
         Private _NBioAPI As NITGEN.SDK.NBioBSP.NBioAPI
         Private _IndexSearch As NITGEN.SDK.NBioBSP.NBioAPI.IndexSearch

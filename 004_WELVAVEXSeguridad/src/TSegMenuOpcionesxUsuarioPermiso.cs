@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using WELVAVEX.AccesoTablas;
+using WELVAVEX.AccesoDatos;
 using WELVAVEX.Mensajes;
 namespace WELVAVEX.Seguridad
 {

@@ -4,7 +4,8 @@ using System.Data;
 using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Mensajes;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
+using TRegSegMenuOpcionesxUsuarioTemporal = WELVAVEX.AccesoTablas.TRegSegMenuOpcionesXUsuarioTemporal;
 
 namespace WELVAVEX.Seguridad
 {

@@ -5,6 +5,7 @@ using System.Linq;
 namespace WELVAVEX.Seguridad
 {
     using global::WELVAVEX.AccesoTablas;
+    using global::WELVAVEX.AccesoDatos;
     using global::System.Data;
 
     /// <summary>

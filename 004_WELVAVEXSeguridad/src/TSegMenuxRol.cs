@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using TRegSegMenuxRol = WELVAVEX.AccesoTablas.TRegSegMenuXRol;
 
 namespace WELVAVEX.Seguridad
 {

@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using TRegSegMenuxUsuario = WELVAVEX.AccesoTablas.TRegSegMenuXUsuario;
 
 namespace WELVAVEX.Seguridad
 {
     using global::WELVAVEX.AccesoTablas;
+    using global::WELVAVEX.AccesoDatos;
     using global::System.Data;
 
     /// <summary>

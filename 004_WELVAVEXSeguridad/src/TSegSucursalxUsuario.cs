@@ -4,6 +4,7 @@ using WELVAVEX.Mensajes;
 using System;
 using System.Collections.Generic;
 using System.Data;
+using TRegSegSucursalxUsuario = WELVAVEX.AccesoTablas.TRegSegSucursalXUsuario;
 
 namespace WELVAVEX.Seguridad
 {

@@ -5,6 +5,7 @@ Imports Welvavex.Parametros
 Imports System.Data
 Imports System.Data.SqlClient
 Imports WELVAVEX.Seguridad
+Imports D_E = WELVAVEX.AccesoDatos.OperadoresFiltros
 
 Namespace WELVAVEX.Seguridad
 Partial Class TSegUsuario

@@ -10,8 +10,6 @@ Namespace WELVAVEX.Seguridad
     Partial Public Class TSegUsuario
         Inherits TManagerTable
 
-        Const Valor_Llave As String = "12345678"          'Palabra de 8 caracteres o bytes
-        Const Valor_Llave_AES As String = "AES_KEY_PLACEHOLDER"
 
         Private Function Insertar_Alta_Masiva_Usuario() As Boolean
 

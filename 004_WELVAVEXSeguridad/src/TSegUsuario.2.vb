@@ -358,7 +358,7 @@ Partial Public Class TSegUsuario
                         mUsuario = (From A In ssql.Data.Rows
                                     Select New TRegSegUsuario With {.Usuario_Id = A("Usuario_Id"),
                                                                     .Nombre = A("Usuario_Nombre"),
-                                                                    .Usuario_Login = A("Usuario_Login"),
+                                                                    .Login = A("Usuario_Login"),
                                                                     .Rol_Id = A("Rol_Id")}).FirstOrDefault()
 
                         _Cols = mUsuario

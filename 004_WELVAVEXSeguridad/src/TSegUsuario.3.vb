@@ -7,6 +7,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoTablas.TParam
 Imports System.Security.Cryptography
 Imports WELVAVEX.MENSAJES
+Imports TCompara = WELVAVEX.AccesoDatos.OperadoresFiltros
+Imports TDato = WELVAVEX.AccesoTablas.TParam
 
 Namespace WELVAVEX.Seguridad
 Partial Public Class TSegUsuario

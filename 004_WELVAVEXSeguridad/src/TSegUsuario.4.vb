@@ -168,7 +168,7 @@ Partial Public Class TSegUsuario
                             If .RowCount > 0 Then
                                 ' Only granted checks are logged; a denial writes nothing. True is
                                 ' returned whatever Insert reports.
-                                Dim oBit As New WELVAVEX.AccesoTablas.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
+                                Dim oBit As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
                                 oBit.Col = pOpcion
                                 ' The log row takes the user id from _Cols, overwriting whatever
                                 ' Usuario_Id came in pOpcion.
@@ -225,7 +225,7 @@ Partial Public Class TSegUsuario
                         .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Usuario_Id))
                         If .Open Then
                             If .RowCount > 0 Then
-                                Dim oBit As New WELVAVEX.AccesoTablas.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
+                                Dim oBit As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
                                 oBit.Col = pOpcion
                                 oBit.Col.Usuario_Id = Me._Cols.Usuario_Id
                                 oBit.Insert()
@@ -273,7 +273,7 @@ Partial Public Class TSegUsuario
                     .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Usuario_Id))
                     If .Open Then
                         If .RowCount > 0 Then
-                            Dim oBit As New WELVAVEX.AccesoTablas.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
+                            Dim oBit As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
                             ' The log row gets Documento = 1, a single space in Descripcion and
                             ' Tipo_Documento, and empty Comentario and Pantalla.
                             With oBit
@@ -331,7 +331,7 @@ Partial Public Class TSegUsuario
                     .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Usuario_Id))
                     If .Open Then
                         If .RowCount > 0 Then
-                            Dim oBit As New WELVAVEX.AccesoTablas.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
+                            Dim oBit As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Me._Transaccion.Conexion)
                             oBit.Col = pOpcion
                             oBit.Col.Usuario_Id = Me._Cols.Usuario_Id
                             oBit.Insert()

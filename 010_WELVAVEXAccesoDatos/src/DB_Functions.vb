@@ -122,6 +122,8 @@ End Class
 Public Class TDatePart
 	Inherits TExpFunctions
 	Protected _DatePart As PartOfDate
+	' Other names share these values, so the SQL keyword comes from here and not from ToString.
+	Friend Shared ReadOnly NombresPart() As String = {"YYYY", "YY", "MM", "DD", "HH", "MI", "SS", "WW", "DY", "DW"}
 	Public Sub New(expression As TExpresion, DatePart As PartOfDate, NameCampo As String)
 		_Expr = expression
 		_NameCampo = NameCampo
@@ -133,11 +135,10 @@ Public Class TDatePart
 
 	Public Overrides Function Fx(BD As TipoBaseDatos) As String
 		If BD = TipoBaseDatos.MSSQL Then
-			' The enum member name is written as given, so in SQL Server it must be a valid
-			' DATEPART keyword and in Oracle a valid TO_CHAR format.
-			Return "DatePart(" & _DatePart.ToString & ", " & _Expr.Fx(BD) & ") "
+			' NombresPart gives the DATEPART keyword in SQL Server and the TO_CHAR format in Oracle.
+			Return "DatePart(" & NombresPart(_DatePart) & ", " & _Expr.Fx(BD) & ") "
 		Else
-			Return "To_CHAR( " & _Expr.Fx(BD) & ",'" & _DatePart.ToString & "') "
+			Return "To_CHAR( " & _Expr.Fx(BD) & ",'" & NombresPart(_DatePart) & "') "
 		End If
 	End Function
 End Class
@@ -161,9 +162,8 @@ Public Class TDateADD
 
 	Public Overrides Function Fx(BD As TipoBaseDatos) As String
 		If BD = TipoBaseDatos.MSSQL Then
-			' SQL Server order is DATEADD(part, amount, date); the part keyword is the enum member
-			' name.
-			Return "DateAdd(" & _DatePart.ToString & ", " & _ExprCantidad.Fx(BD) & ", " & _Expr.Fx(BD) & ") "
+			' SQL Server order is DATEADD(part, amount, date); the part keyword comes from NombresPart.
+			Return "DateAdd(" & TDatePart.NombresPart(_DatePart) & ", " & _ExprCantidad.Fx(BD) & ", " & _Expr.Fx(BD) & ") "
 		Else
 			Return ""
 		End If
@@ -284,6 +284,33 @@ Public Class TExpSimples
 	Public Sub New()
 		_TipoExp = "ExpSimples"
 	End Sub
+
+	' Callers pass plain values where an expression goes (Into("Col", _Cols.X), Where(f, , _Cols.X)):
+	' each becomes the TValue they stand for.
+	Public Shared Widening Operator CType(ByVal pValue As String) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Integer) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Long) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Short) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Double) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Decimal) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Boolean) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
+	Public Shared Widening Operator CType(ByVal pValue As Date) As TExpSimples
+		Return New TValue(pValue)
+	End Operator
 End Class
 Public Class TExpOperation
 	Inherits TExpSimples
@@ -328,6 +355,8 @@ Public Class TExpOperation
 			' In T-SQL "&" is bitwise AND.
 			Case OperacionExp.BitAnd
 				Fx = "( " & _Valor1.Fx(BD) & " & " & _Valor2.Fx(BD) & ") "
+			Case OperacionExp.Mod
+				Fx = "( " & _Valor1.Fx(BD) & " % " & _Valor2.Fx(BD) & ") "
 			Case Else
 				Fx = "( " & _Valor1.Fx(BD) & " * " & _Valor2.Fx(BD) & ") "
 		End Select
@@ -410,6 +439,8 @@ End Class
 Public Class TCast
 	Inherits TExpFunctions
 	Private _Type As TypeField
+	' Other names share these values, so the SQL type comes from here and not from ToString.
+	Private Shared ReadOnly _NombresType() As String = {"Money", "Float", "Int", "Smallint", "Varchar", "Bit"}
 	Private _Exp As TExpresion
 	Private _Tamano As String
 	Public Sub New(pExp As TExpresion, pType As TypeField)
@@ -441,12 +472,12 @@ Public Class TCast
 	End Function
 
 	Public Overrides Function Fx(BD As TipoBaseDatos) As String
-		' The size is only used for Varchar; for other types it is ignored. The type name is the
-		' enum member name, so each member must be spelled as a valid SQL type.
+		' The size is only used for Varchar; for other types it is ignored. The type name comes
+		' from _NombresType.
 		If _Type = TypeField.Varchar AndAlso Not String.IsNullOrEmpty(_Tamano) Then
-			Fx = " CAST ( " & _Exp.Fx(BD) & " as " & _Type.ToString() & "(" & _Tamano & "))"
+			Fx = " CAST ( " & _Exp.Fx(BD) & " as " & _NombresType(_Type) & "(" & _Tamano & "))"
 		Else
-			Fx = " CAST ( " & _Exp.Fx(BD) & " as " & _Type.ToString() & ")"
+			Fx = " CAST ( " & _Exp.Fx(BD) & " as " & _NombresType(_Type) & ")"
 		End If
 	End Function
 End Class
@@ -625,6 +656,13 @@ Public Module Rutinas
     ''' </summary>
     Public Function GetTime(pDate As Date) As DateTime
         GetTime = "1900/01/01 " & pDate.ToShortTimeString
+    End Function
+
+    ''' <summary>Spanish name of month pMes (1 = Enero); any other number gives "".</summary>
+    Public Function GetMesNombre(pMes As Integer) As String
+        Dim vMeses() As String = {"", "Enero", "Febrero", "Marzo", "Abril", "Mayo", "Junio", "Julio", "Agosto", "Septiembre", "Octubre", "Noviembre", "Diciembre"}
+        If pMes < 1 OrElse pMes > 12 Then Return ""
+        Return vMeses(pMes)
     End Function
     Public Function Redondear(pMonto As Double, pDatos As DataTable) As Double
         Dim DataRedondeo As DataRow = Nothing

@@ -84,6 +84,8 @@ Public Class TJoin
     Inherits TFrom
     Protected _Where As New ArrayList
     Protected _Tipo As TTipoJoin
+    ' Other names share these values, so the SQL keyword comes from here and not from ToString.
+    Protected Shared ReadOnly _NombresTipo() As String = {"Left", "Right", "Inner", "Full"}
     Public Sub New(ByVal pTipo As TTipoJoin, ByVal pTable As String, ByVal pAlias As String, optional pWith_Hint as boolean = TRUE)    
         MyBase.new(pTable, pAlias, pWith_Hint)
         _Tipo = pTipo
@@ -117,10 +119,16 @@ Public Class TJoin
         Next _Item
 
 
-        Return _Tipo.toString() & " Join " & MyBase.Value(BD) & vbCr & Wheres
+        Return _NombresTipo(_Tipo) & " Join " & MyBase.Value(BD) & vbCr & Wheres
     End Function
-    Public Overridable Sub Where(ByVal Valor1 As TExpSimples, ByVal Comparacion As OperadoresFiltros, ByVal Valor2 As TExpSimples)
+    ''' <summary>
+    ''' A left-out operator means Igual.
+    ''' </summary>
+    Public Overridable Sub Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
         _Where.Add(New TWhere(Valor1, Comparacion, Valor2, Nothing))
+    End Sub
+    Public Overridable Sub Where(ByVal Valor1 As TExpSimples, ByVal Valor2 As TExpSimples)
+        _Where.Add(New TWhere(Valor1, OperadoresFiltros.Igual, Valor2, Nothing))
     End Sub
 
 End Class

@@ -43,13 +43,20 @@ Public Class TQuery : Inherits TStandarQuery
     Public Overridable Sub Selected(ByVal Valor As TExpresion)
         _Select.Add(Valor)
     End Sub
-    Public Overridable Overloads Sub OrdenBy(ByVal pAlias As String, ByVal pCampo As String, ByVal pTipo As TipoOrden)
+    Public Overridable Sub Selected(ByVal pAlias As String, ByVal pCampo As String, Optional ByVal pNombre As String = "")
+        If pNombre = "" Then
+            _Select.Add(New TField(pAlias, pCampo))
+        Else
+            _Select.Add(New TField(pAlias, pCampo, pNombre))
+        End If
+    End Sub
+    Public Overridable Overloads Sub OrdenBy(ByVal pAlias As String, ByVal pCampo As String, Optional ByVal pTipo As TipoOrden = TipoOrden.Ninguno)
         _Ordenes.Add(New TOrdenBy(New TField(pAlias, pCampo), pTipo))
     End Sub
     Public Overridable Sub GroupBy(ByVal pAlias As String, ByVal pCampo As String)
         _Grupos_Manual.Add(New TGroupBy(New TField(pAlias, pCampo)))
     End Sub
-    Public Overridable Overloads Sub OrdenBy(ByVal Exp As TExpSimples, ByVal pTipo As TipoOrden)
+    Public Overridable Overloads Sub OrdenBy(ByVal Exp As TExpSimples, Optional ByVal pTipo As TipoOrden = TipoOrden.Ninguno)
         _Ordenes.Add(New TOrdenBy(Exp, pTipo))
     End Sub
     Public Overridable Function Open() As Boolean
@@ -218,6 +225,11 @@ Public MustInherit Class TSql
         Inicialize()
     End Sub
 
+    ReadOnly Property Self() As TSql
+        Get
+            Return Me
+        End Get
+    End Property
     ReadOnly Property SQL() As String
         Get
             Return _Sql
@@ -287,14 +299,49 @@ Public Class TStandarQuery : Inherits TSql
         _MsgError = ""
         Me._Data.Rows.Clear()
     End Sub
+    ''' <summary>
+    ''' Callers reach the operators through the query, as in Query.Operador.Igual or
+    ''' TQuery.eOperadores.Igual.
+    ''' </summary>
+    Public Shared ReadOnly Property Operador() As OperadoresFiltros
+        Get
+            Return OperadoresFiltros.Igual
+        End Get
+    End Property
+    Public Shared ReadOnly Property Operadores() As OperadoresFiltros
+        Get
+            Return OperadoresFiltros.Igual
+        End Get
+    End Property
+    Public Shared ReadOnly Property eOperadores() As OperadoresFiltros
+        Get
+            Return OperadoresFiltros.Igual
+        End Get
+    End Property
     Public Overridable Sub From(ByVal Table As TFrom)
         _From.Add(Table)
+    End Sub
+    Public Overridable Sub From(ByVal pTable As String, ByVal pAlias As String)
+        _From.Add(New TFrom(pTable, pAlias))
     End Sub
     Public Overridable Sub CrossApply(ByVal Query As TCrossApply)
         _CrossApply.Add(Query)
     End Sub
-    Public Overridable Overloads Sub Where(ByVal Valor1 As TExpSimples, ByVal Comparacion As OperadoresFiltros, ByVal Valor2 As TExpSimples)
+    ''' <summary>
+    ''' A left-out operator means Igual.
+    ''' </summary>
+    Public Overridable Overloads Sub Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
         _WhereAND.Add(New TWhere(Valor1, Comparacion, Valor2, Nothing))
+    End Sub
+    Public Overridable Overloads Sub Where(ByVal Valor1 As TExpSimples, ByVal Valor2 As TExpSimples)
+        _WhereAND.Add(New TWhere(Valor1, OperadoresFiltros.Igual, Valor2, Nothing))
+    End Sub
+    ''' <summary>A column named by text, with or without its table alias.</summary>
+    Public Overridable Overloads Sub Where(ByVal pCampo As String, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
+        Where(New TField(pCampo), Comparacion, Valor2)
+    End Sub
+    Public Overridable Overloads Sub Where(ByVal pAlias As String, ByVal pCampo As String, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
+        Where(New TField(pAlias, pCampo), Comparacion, Valor2)
     End Sub
     Public Overridable Overloads Sub Where(ByVal pWhere As TWhere)
         _WhereAND.Add(pWhere)

@@ -145,8 +145,8 @@ namespace WELVAVEX.PlanLealtad
         private void Solicitar_Codigo_DF()
         {
             _Tarjeta_Puntos_Canje = new TLealtad().Consulta_Solicita_Tarjeta(_Url_Lealtad, _Token, _Emp_Id, _Suc_Id, _Caja_Id,
-                _Terminal_Id, TipoSolicitud: 3, Con_Saldo: true, Con_Historial: false, Usuario: _Usuario, 
-                Tarjeta_Info: "", Canjear_Articulos: true, Remover_Items_Sin_Valor: true);
+                _Terminal_Id, pTipo_Tarjeta: 3, pEsCanje: true, pEsCupon: false, pUsuario: _Usuario, 
+                pArticulos: "", pEs_PV: true, pEs_FP: true);
 
             // On null the labels keep their initial "0" / "0.00" texts and the list stays empty.
             if (_Tarjeta_Puntos_Canje != null)

@@ -1,5 +1,4 @@
 using FlexCell;
-using WELVAVEX.PlanLealtad.Componentes;
 using Newtonsoft.Json;
 using System;
 using System.Windows.Forms;

@@ -268,5 +268,18 @@ namespace WELVAVEX.PlanLealtad
         }
 
         #endregion
+
+        private System.ComponentModel.IContainer components = null;
+        private System.Windows.Forms.Label label1;
+        internal System.Windows.Forms.ImageList ListaImagenes;
+        internal System.Windows.Forms.Panel pnl_Botones;
+        internal System.Windows.Forms.Button btnActivar;
+        internal System.Windows.Forms.Button Bn_Consultar;
+        internal System.Windows.Forms.Button Bn_Salir;
+        internal System.Windows.Forms.Button Bn_Teclado;
+        internal System.Windows.Forms.Panel Pn_BannerEnc;
+        internal System.Windows.Forms.Label lblTitulo;
+        internal System.Windows.Forms.TextBox txtTarjeta;
+        internal System.Windows.Forms.PictureBox ImgBuscando;
     }
 }

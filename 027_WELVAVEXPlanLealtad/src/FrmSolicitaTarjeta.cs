@@ -12,6 +12,124 @@ namespace WELVAVEX.PlanLealtad
 {
 public partial class FrmSolicitaTarjeta : Form
     {
+        private string _Url_Lealtad;
+        private string _Url_Lealtad_Tarjeta;
+        private string _Url_Lealtad_Socio;
+        private string _Token;
+        private int _Emp_Id;
+        private int _Suc_Id;
+        private int _Caja_Id;
+        private string _Terminal_Id;
+        private int _Tipo_Tarjeta;
+        private bool _Es_Canje;
+        private bool _Es_Cupon;
+        private string _Usuario_Id;
+        private string _Articulos;
+        private TarjetaModel _tarjeta;
+        private TConfiguracion configuracion;
+
+        //Llave generada para AES
+        private const string Valor_Llave_AES = "AES_KEY_PLACEHOLDER";
+
+        public FrmSolicitaTarjeta()
+        {
+            InitializeComponent();
+            configuracion = new TConfiguracion();
+            configuracion.Establecer_Colores();
+        }
+
+        /// <summary>
+        /// pUrl_Lealtad is the loyalty API's base address. Returns the card read by Consultar
+        /// (Msg_Error empty), or null when the user leaves with Salir.
+        /// </summary>
+        public TarjetaModel Ejecutar(string pUrl_Lealtad, string pToken, int pEmp_Id, int pSuc_Id, int pCaja_Id, string pTerminal_Id, int pTipo_Tarjeta, bool pEsCanje, bool pEsCupon, string pUsuario, string pArticulos, bool pEs_PV, bool pEs_FP)
+        {
+            _Url_Lealtad = pUrl_Lealtad;
+            _Url_Lealtad_Tarjeta = pUrl_Lealtad + "/Api/Tarjeta/Consulta_Tarjeta";
+            _Url_Lealtad_Socio = pUrl_Lealtad + "/Api/Socio/Consulta_Socio";
+            _Token = pToken;
+            _Emp_Id = pEmp_Id;
+            _Suc_Id = pSuc_Id;
+            _Caja_Id = pCaja_Id;
+            _Terminal_Id = pTerminal_Id;
+            _Tipo_Tarjeta = pTipo_Tarjeta;
+            _Es_Canje = pEsCanje;
+            _Es_Cupon = pEsCupon;
+            _Usuario_Id = pUsuario;
+            _Articulos = pArticulos;
+            _tarjeta = new TarjetaModel();
+
+            if (_Es_Cupon) lblTitulo.Text = "Cupón"; else if (_Es_Canje) lblTitulo.Text = "Código de Canje"; else lblTitulo.Text = "Tarjeta de Plan de Lealtad";
+            Cambiar_Formato_Pantalla();
+            ActiveControl = txtTarjeta;
+            ShowDialog();
+            return _tarjeta;
+        }
+
+        private void FrmSolicitaTarjeta_Load(object sender, EventArgs e)
+        {
+            this.FormBorderStyle = FormBorderStyle.None;
+            this.Region = new System.Drawing.Region(Figura_Redondeada());
+            this.BackColor = configuracion.colores.ColorOtrasFormas;
+        }
+
+        private void FrmSolicitaTarjeta_Paint(object sender, PaintEventArgs e)
+        {
+            e.Graphics.DrawPath(new System.Drawing.Pen(configuracion.colores.ColorBordeOtrasFormas, 2), Figura_Redondeada());
+        }
+
+        private System.Drawing.Drawing2D.GraphicsPath Figura_Redondeada()
+        {
+            System.Drawing.Drawing2D.GraphicsPath oPath = new System.Drawing.Drawing2D.GraphicsPath();
+            oPath.StartFigure();
+            oPath.AddArc(new System.Drawing.Rectangle(0, 0, 15, 15), 180, 90);
+            oPath.AddLine(15, 0, this.Width - 15, 0);
+            oPath.AddArc(new System.Drawing.Rectangle(this.Width - 15, 0, 15, 15), -90, 90);
+            oPath.AddLine(this.Width, 15, this.Width, this.Height - 15);
+            oPath.AddArc(new System.Drawing.Rectangle(this.Width - 15, this.Height - 15, 15, 15), 0, 90);
+            oPath.AddLine(this.Width - 15, this.Height, 15, this.Height);
+            oPath.AddArc(new System.Drawing.Rectangle(0, this.Height - 15, 15, 15), 90, 90);
+            oPath.CloseFigure();
+            return oPath;
+        }
+
+        /// <summary>
+        /// Looks the text up as a card, coupon or redemption code; a plain card that is not found
+        /// is looked up again as the member's identification. Closes only on success.
+        /// </summary>
+        private void Bn_Consultar_Click(object sender, EventArgs e)
+        {
+            if (txtTarjeta.Text == "") return;
+            string Mensaje = "";
+            ImgBuscando.Visible = true;
+            Application.DoEvents();
+            bool Encontrada = Consultar_Tarjeta(ref Mensaje);
+            if (!Encontrada && !_Es_Cupon && !_Es_Canje) Encontrada = Consultar_Tarjeta_Identificador_Socio(ref Mensaje);
+            ImgBuscando.Visible = false;
+            if (Encontrada)
+                Close();
+            else
+                configuracion.ShowMessage(MensajeTipo.Warning, lblTitulo.Text, Mensaje != "" ? Mensaje : _tarjeta.Msg_Error);
+        }
+
+        /// <summary>
+        /// Activates a physical card and looks it up once activated.
+        /// </summary>
+        private void btnActivar_Click(object sender, EventArgs e)
+        {
+            string Tarjeta = new FrmTarjetaFisicaActivar().Ejecutar(_Url_Lealtad + "/Api/Plan/Consulta_Planes", _Url_Lealtad + "/Api/Tarjeta/Activar_Tarjeta",
+                _Token, _Emp_Id, _Tipo_Tarjeta, _Suc_Id, _Caja_Id, _Terminal_Id, _Usuario_Id);
+            if (Tarjeta == "") return;
+            txtTarjeta.Text = Tarjeta;
+            Bn_Consultar_Click(Bn_Consultar, null);
+        }
+
+        private void Bn_Salir_Click(object sender, EventArgs e)
+        {
+            _tarjeta = null;
+            Close();
+        }
+
        /// <summary>
        /// Looks up the member by identification number and fills _tarjeta from the main card, or
        /// from the first card when none is flagged main. Returns false on a service failure or

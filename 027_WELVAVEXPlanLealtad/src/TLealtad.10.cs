@@ -7,12 +7,6 @@ using Newtonsoft.Json;
 namespace WELVAVEX.PlanLealtad {
     public partial class TLealtad
     {
-        /// <summary>
-        /// Key passed to EncriptarAES for both the card number and the document id, so the service
-        /// must decrypt with the same value.
-        /// </summary>
-        private const string Valor_Llave_AES = "AES_KEY_REPLACE_ME_32_CHARS_XXXX";
-
         public TarjetaActivaModel Activar_Tarjeta(string pUrl_Lealtad, string pToken, int pEmp_Id, int pSuc_Id,
             int pCaja_Id, int pFactura, string pTerminal, string pUsuario, int pPlan_Id, int pTipo_Tarjeta,
             string pTarjeta, bool pEnviar_Correo, string pDF_Id, double pSaldo)

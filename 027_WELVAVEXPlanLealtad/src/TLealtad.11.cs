@@ -11,7 +11,6 @@ namespace WELVAVEX.PlanLealtad
 {
     public partial class TLealtad
     {
-        private const string Valor_Llave_AES = "AES_KEY_PLACEHOLDER";
         public TarjetaActivaModel GiftCard_Recarga(string pUrl_Lealtad, string pToken, int pEmp_Id, int pSuc_Id,
             int pCaja_Id, int pFactura, string pTerminal, string pUsuario, string pTarjeta, bool pEnviar_Correo,
             string pDF_Id, double pMonto_Recarga)

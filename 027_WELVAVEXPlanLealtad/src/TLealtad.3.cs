@@ -26,7 +26,7 @@ namespace WELVAVEX.PlanLealtad
                     // Only the card number is sent encrypted, and the key comes from this
                     // instance. An empty card number is still passed through encryption, so the
                     // request always has a value in this field.
-                    string wTarjetaCifrada = EncriptarAES(pSocio_Tarjeta, this.Valor_Llave_AES);
+                    string wTarjetaCifrada = EncriptarAES(pSocio_Tarjeta, Valor_Llave_AES);
                     // String values go through JsonConvert.ToString so quotes and backslashes are
                     // escaped, and nulls become "". The numeric ids are sent quoted as JSON
                     // strings, so the service receives them as text.

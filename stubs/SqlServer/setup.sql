@@ -1,0 +1,82 @@
+-- What the SQL Server stand-in (Program.cs) installs once in each PostgreSQL database it serves: SQL Server's functions
+-- and operators that the program's SQL uses and PostgreSQL lacks, and the table of the columns' SQL Server names and types.
+CREATE EXTENSION IF NOT EXISTS citext;
+CREATE TABLE sqlserver_columns (tbl text, col text, name text, type text, PRIMARY KEY (tbl, col));
+
+-- bit columns are boolean: they take 1/0 and compare with 1/0
+UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'integer'::regtype AND casttarget = 'boolean'::regtype;
+CREATE FUNCTION sql_bool_eq(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = ($2 <> 0)';
+CREATE FUNCTION sql_bool_ne(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> ($2 <> 0)';
+CREATE FUNCTION sql_int_eq(integer, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT ($1 <> 0) = $2';
+CREATE FUNCTION sql_int_ne(integer, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT ($1 <> 0) <> $2';
+CREATE OPERATOR = (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = sql_bool_eq);
+CREATE OPERATOR <> (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = sql_bool_ne);
+CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_eq);
+CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_ne);
+
+-- '+' between strings, and datetime + days
+CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
+CREATE FUNCTION sql_add_days(timestamp, numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1 + $2 * interval ''1 day''';
+CREATE FUNCTION sql_subtract_days(timestamp, numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1 - $2 * interval ''1 day''';
+CREATE OPERATOR + (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = sql_add_days);
+CREATE OPERATOR - (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = sql_subtract_days);
+
+CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql VOLATILE AS 'SELECT clock_timestamp()::timestamp(3)';
+CREATE FUNCTION sql_isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION sql_isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2 <> 0)';
+CREATE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
+CREATE FUNCTION charindex(text, text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT strpos($2, $1)';
+CREATE FUNCTION charindex(text, text, integer) RETURNS integer LANGUAGE sql IMMUTABLE
+  AS 'SELECT CASE WHEN strpos(substr($2, $3), $1) = 0 THEN 0 ELSE strpos(substr($2, $3), $1) + greatest($3, 1) - 1 END';
+CREATE FUNCTION replicate(text, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT repeat($1, $2)';
+CREATE FUNCTION space(integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT repeat('' '', $1)';
+CREATE FUNCTION newid() RETURNS uuid LANGUAGE sql VOLATILE AS 'SELECT gen_random_uuid()';
+CREATE FUNCTION round(double precision, integer) RETURNS double precision LANGUAGE sql IMMUTABLE AS 'SELECT round($1::numeric, $2)::double precision';
+CREATE FUNCTION round(numeric, integer, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $3 = 0 THEN round($1, $2) ELSE trunc($1, $2) END';
+CREATE FUNCTION isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE
+  AS $$SELECT CASE WHEN $1 ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END$$;
+CREATE FUNCTION iif(boolean, anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $1 THEN $2 ELSE $3 END';
+CREATE FUNCTION year(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(year FROM $1)::integer';
+CREATE FUNCTION month(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(month FROM $1)::integer';
+CREATE FUNCTION day(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(day FROM $1)::integer';
+
+-- DateAdd/DatePart/DateDiff: the stand-in passes the date part as a string
+CREATE FUNCTION dateadd(text, numeric, timestamp) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE $1 WHEN 'year' THEN $3 + make_interval(years => trunc($2)::integer)
+    WHEN 'quarter' THEN $3 + make_interval(months => 3 * trunc($2)::integer)
+    WHEN 'month' THEN $3 + make_interval(months => trunc($2)::integer)
+    WHEN 'week' THEN $3 + make_interval(weeks => trunc($2)::integer)
+    WHEN 'hour' THEN $3 + trunc($2) * interval '1 hour'
+    WHEN 'minute' THEN $3 + trunc($2) * interval '1 minute'
+    WHEN 'second' THEN $3 + trunc($2) * interval '1 second'
+    WHEN 'millisecond' THEN $3 + trunc($2) * interval '1 millisecond'
+    ELSE $3 + trunc($2) * interval '1 day' END $$;
+CREATE FUNCTION datepart(text, timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE $1 WHEN 'weekday' THEN extract(dow FROM $2)::integer + 1
+    WHEN 'dayofyear' THEN extract(doy FROM $2)::integer
+    WHEN 'week' THEN (extract(doy FROM $2)::integer + extract(dow FROM date_trunc('year', $2))::integer - 1) / 7 + 1
+    WHEN 'millisecond' THEN (extract(milliseconds FROM $2)::integer % 1000)
+    WHEN 'second' THEN floor(extract(second FROM $2))::integer
+    ELSE date_part($1, $2)::integer END $$;
+CREATE FUNCTION datediff(text, timestamp, timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE $1 WHEN 'year' THEN extract(year FROM $3)::integer - extract(year FROM $2)::integer
+    WHEN 'quarter' THEN (extract(year FROM $3)::integer * 4 + extract(quarter FROM $3)::integer) - (extract(year FROM $2)::integer * 4 + extract(quarter FROM $2)::integer)
+    WHEN 'month' THEN (extract(year FROM $3)::integer * 12 + extract(month FROM $3)::integer) - (extract(year FROM $2)::integer * 12 + extract(month FROM $2)::integer)
+    WHEN 'week' THEN (($3::date - extract(dow FROM $3)::integer) - ($2::date - extract(dow FROM $2)::integer)) / 7
+    WHEN 'hour' THEN (extract(epoch FROM date_trunc('hour', $3) - date_trunc('hour', $2)) / 3600)::integer
+    WHEN 'minute' THEN (extract(epoch FROM date_trunc('minute', $3) - date_trunc('minute', $2)) / 60)::integer
+    WHEN 'second' THEN extract(epoch FROM date_trunc('second', $3) - date_trunc('second', $2))::integer
+    WHEN 'millisecond' THEN (extract(epoch FROM $3 - $2) * 1000)::integer
+    ELSE $3::date - $2::date END $$;
+
+-- IDENT_CURRENT('T') and @@IDENTITY
+CREATE FUNCTION ident_current(text) RETURNS numeric LANGUAGE plpgsql STABLE AS $$
+DECLARE sequence text; value numeric;
+BEGIN
+  SELECT pg_get_serial_sequence(a.attrelid::regclass::text, a.attname) INTO sequence FROM pg_attribute a
+   WHERE a.attrelid = to_regclass(lower(regexp_replace(replace(replace($1, '[', ''), ']', ''), '^.*\.', ''))) AND a.attidentity <> '';
+  SELECT coalesce(s.last_value, s.start_value) INTO value FROM pg_sequences s WHERE s.schemaname || '.' || s.sequencename = sequence;
+  RETURN value;
+END $$;
+CREATE FUNCTION sql_identity() RETURNS numeric LANGUAGE plpgsql VOLATILE AS $$
+BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $$;

@@ -1,0 +1,212 @@
+using System;
+using System.Data;
+using System.Data.SqlClient;
+using Xunit;
+
+namespace SqlServerStub.Tests
+{
+    // Each test goes through a real SqlConnection to the stand-in that stubs/SqlServer/start.sh started.
+    public class SqlServerStubTests
+    {
+        static readonly string ConnectionString = Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION")
+            ?? "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5";
+
+        static SqlConnection Open()
+        {
+            var connection = new SqlConnection(ConnectionString);
+            connection.Open();
+            return connection;
+        }
+
+        static void Run(SqlConnection connection, string sql)
+        {
+            using (var command = new SqlCommand(sql, connection)) command.ExecuteNonQuery();
+        }
+
+        static DataTable Select(SqlConnection connection, string sql)
+        {
+            var table = new DataTable();
+            using (var command = new SqlCommand(sql, connection))
+            using (var reader = command.ExecuteReader()) table.Load(reader);
+            return table;
+        }
+
+        static void CreateTable(SqlConnection connection, string name)
+        {
+            Run(connection, "DROP TABLE IF EXISTS " + name);
+            Run(connection, "CREATE TABLE [dbo].[" + name + "] (Id int IDENTITY(1,1) NOT NULL, Nombre varchar(50) NULL, " +
+                "Activo bit NOT NULL, Monto money NULL, Fecha datetime NULL, Dia date NULL, Peso float NULL, Nivel tinyint NULL, Total decimal(18,2) NULL, " +
+                "Foto varbinary(max) NULL, CONSTRAINT [PK_" + name + "] PRIMARY KEY CLUSTERED ([Id] ASC)) ON [PRIMARY]\r\nGO");
+        }
+
+        [Fact]
+        public void TableDefinitionLiteralsAndColumnTypes()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Tipos");
+                Run(connection, "Insert Into dbo.Stub_Tipos (Nombre, Activo, Monto, Fecha, Dia, Peso, Nivel, Total) " +
+                    "Values ('Ana', 1, 12.5, '20240105 10:11:12', '20240106', 1.25, 7, 3.10)");
+                var row = Select(connection, "Select * From dbo.Stub_Tipos A WITH(NOLOCK) Where A.Activo = 1").Rows[0];
+                Assert.Equal("Id", row.Table.Columns[0].ColumnName);
+                Assert.Equal(1, row["Id"]);
+                Assert.Equal("Ana", row["Nombre"]);
+                Assert.Equal(true, row["Activo"]);
+                Assert.Equal(12.5m, row["Monto"]);
+                Assert.Equal(new DateTime(2024, 1, 5, 10, 11, 12), row["Fecha"]);
+                Assert.Equal(new DateTime(2024, 1, 6), row["Dia"]);
+                Assert.Equal(1.25, row["Peso"]);
+                Assert.Equal((byte)7, row["Nivel"]);
+                Assert.Equal(3.10m, row["Total"]);
+                Assert.Equal(DBNull.Value, row["Foto"]);
+            }
+        }
+
+        [Fact]
+        public void FunctionsConversionsAndTextComparisons()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Funciones");
+                Run(connection, "Insert Into dbo.Stub_Funciones (Nombre, Activo, Fecha) Values ('Ana', 0, '20240105 08:09:10')");
+                var row = Select(connection,
+                    "Select Convert(VarChar(10), A.Fecha, 112) F112, Convert(VarChar(10), A.Fecha, 103) F103, Convert(VarChar(10), A.Fecha, 101) F101, " +
+                    "Convert(VarChar(8), A.Fecha, 108) F108, CONVERT(VARCHAR(9), A.Fecha, 6) F6, Convert(VarChar(12), A.Fecha, 114) F114, " +
+                    "Convert(VarChar(10), A.Fecha, 105) F105, Convert(VarChar(19), A.Fecha, 120) F120, CONVERT(INT, '42') Numero, " +
+                    "CAST (A.Activo as Int) Entero, DateAdd(day, 30, A.Fecha) Vence, DatePart(month, A.Fecha) Mes, DateDiff(day, A.Fecha, '20240110') Dias, " +
+                    "isNull(A.Monto, 0) Monto, A.Nombre + ' ' + [Nombre] Doble, getdate() Ahora, COUNT(A.Id) " +
+                    "From dbo.Stub_Funciones A WITH(NOLOCK) Where A.Nombre = 'ANA' And A.Nombre Like 'an%' And A.Activo = 0 " +
+                    "Group By A.Fecha, A.Activo, A.Monto, A.Nombre").Rows[0];
+                Assert.Equal("20240105", row["F112"]);
+                Assert.Equal("05/01/2024", row["F103"]);
+                Assert.Equal("01/05/2024", row["F101"]);
+                Assert.Equal("08:09:10", row["F108"]);
+                Assert.Equal("05 Jan 24", row["F6"]);
+                Assert.Equal("08:09:10:000", row["F114"]);
+                Assert.Equal("05-01-2024", row["F105"]);
+                Assert.Equal("2024-01-05 08:09:10", row["F120"]);
+                Assert.Equal(42, row["Numero"]);
+                Assert.Equal(0, row["Entero"]);
+                Assert.Equal(new DateTime(2024, 2, 4, 8, 9, 10), row["Vence"]);
+                Assert.Equal(1, row["Mes"]);
+                Assert.Equal(5, row["Dias"]);
+                Assert.Equal(0m, row["Monto"]);
+                Assert.Equal("Ana Ana", row["Doble"]);
+                Assert.True(Math.Abs(((DateTime)row["Ahora"] - DateTime.Now).TotalMinutes) < 1);
+                Assert.Equal("Column1", row.Table.Columns[16].ColumnName);
+                Assert.Equal(1, row[16]);
+            }
+        }
+
+        [Fact]
+        public void RowcountTopIdentityAndCrossApply()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Filas");
+                for (int i = 1; i <= 4; i++)
+                    Run(connection, "Insert Into dbo.Stub_Filas (Nombre, Activo) Values ('N" + i + "', 1)");
+                Assert.Equal(4m, Select(connection, "Select IDENT_CURRENT('dbo.Stub_Filas') Ultimo").Rows[0]["Ultimo"]);
+                Assert.Equal(4m, Select(connection, "Select @@IDENTITY").Rows[0][0]);
+                Run(connection, " Set Rowcount 2 ");
+                Assert.Equal(2, Select(connection, "Select Id From dbo.Stub_Filas").Rows.Count);
+                Assert.Equal(2, Select(connection, "Select Nombre From dbo.Stub_Filas").Rows.Count);
+                Run(connection, "Set Rowcount 0");
+                Assert.Equal(4, Select(connection, "Select Id From dbo.Stub_Filas").Rows.Count);
+                var top = Select(connection, "Select TOP 1 Id, (Select TOP 1 B.Nombre From dbo.Stub_Filas B Order By B.Id Desc) Ultimo From dbo.Stub_Filas Order By Id");
+                Assert.Equal(1, top.Rows.Count);
+                Assert.Equal("N4", top.Rows[0]["Ultimo"]);
+                var applied = Select(connection, "Select A.Id, X.Siguiente From dbo.Stub_Filas A CROSS APPLY (Select MIN(B.Id) Siguiente From dbo.Stub_Filas B Where B.Id > A.Id) X Order By A.Id");
+                Assert.Equal(2, applied.Rows[0]["Siguiente"]);
+            }
+        }
+
+        [Fact]
+        public void ParameterisedCommand()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Parametros");
+                using (var command = new SqlCommand("Insert Into Stub_Parametros (Nombre, Activo, Fecha, Total, Foto) Values (@Nombre, @Activo, @Fecha, @Total, @Foto)", connection))
+                {
+                    command.Parameters.AddWithValue("@Nombre", "O'Neil");
+                    command.Parameters.AddWithValue("@Activo", true);
+                    command.Parameters.AddWithValue("@Fecha", new DateTime(2024, 3, 4, 5, 6, 7));
+                    command.Parameters.AddWithValue("@Total", 9.75m);
+                    command.Parameters.Add("@Foto", SqlDbType.VarBinary, -1).Value = new byte[] { 1, 2, 3 };
+                    Assert.Equal(1, command.ExecuteNonQuery());
+                }
+                using (var command = new SqlCommand("Select Nombre, Foto From Stub_Parametros Where Activo = @Activo And Fecha = @Fecha", connection))
+                {
+                    command.Parameters.AddWithValue("@Activo", true);
+                    command.Parameters.AddWithValue("@Fecha", new DateTime(2024, 3, 4, 5, 6, 7));
+                    using (var reader = command.ExecuteReader())
+                    {
+                        Assert.True(reader.Read());
+                        Assert.Equal("O'Neil", reader.GetString(0));
+                        Assert.Equal(new byte[] { 1, 2, 3 }, (byte[])reader[1]);
+                    }
+                }
+            }
+        }
+
+        [Fact]
+        public void TransactionRolledBackLeavesNothing()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Transaccion");
+                using (var transaction = connection.BeginTransaction())
+                {
+                    using (var command = new SqlCommand("Insert Into Stub_Transaccion (Nombre, Activo) Values ('x', 1)", connection, transaction))
+                        command.ExecuteNonQuery();
+                    using (var command = new SqlCommand("Select Count(*) From Stub_Transaccion", connection, transaction))
+                        Assert.Equal(1L, Convert.ToInt64(command.ExecuteScalar()));
+                    transaction.Rollback();
+                }
+                Assert.Equal(0L, Convert.ToInt64(Select(connection, "Select Count(*) From Stub_Transaccion").Rows[0][0]));
+            }
+        }
+
+        [Fact]
+        public void BulkCopyLoadsTheRows()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Masivo");
+                var source = new DataTable();
+                foreach (var name in new[] { "Id", "Nombre", "Activo", "Monto", "Fecha", "Dia", "Peso", "Nivel", "Total", "Foto" })
+                    source.Columns.Add(name, name == "Activo" ? typeof(bool) : name == "Foto" ? typeof(byte[]) : typeof(object));
+                source.Rows.Add(0, "Uno", true, 1.5m, new DateTime(2024, 1, 2), new DateTime(2024, 1, 3), 2.5, 3, 4.25m, new byte[] { 9 });
+                source.Rows.Add(0, "Dos", false, null, null, null, null, null, null, null);
+                using (var bulk = new SqlBulkCopy(connection) { DestinationTableName = "dbo.Stub_Masivo" })
+                    bulk.WriteToServer(source);
+                var rows = Select(connection, "Select Id, Nombre, Activo, Monto, Fecha, Nivel, Total, Foto From Stub_Masivo Order By Id");
+                Assert.Equal(2, rows.Rows.Count);
+                Assert.Equal(1, rows.Rows[0]["Id"]);
+                Assert.Equal("Uno", rows.Rows[0]["Nombre"]);
+                Assert.Equal(true, rows.Rows[0]["Activo"]);
+                Assert.Equal(1.5m, rows.Rows[0]["Monto"]);
+                Assert.Equal(new DateTime(2024, 1, 2), rows.Rows[0]["Fecha"]);
+                Assert.Equal((byte)3, rows.Rows[0]["Nivel"]);
+                Assert.Equal(4.25m, rows.Rows[0]["Total"]);
+                Assert.Equal(new byte[] { 9 }, rows.Rows[0]["Foto"]);
+                Assert.Equal(false, rows.Rows[1]["Activo"]);
+            }
+        }
+
+        [Fact]
+        public void ErrorsReachTheCallerAsSqlException()
+        {
+            using (var connection = Open())
+            {
+                var unknown = Assert.Throws<SqlException>(() => Run(connection, " Exec dbo.Stub_NoExiste 1,2"));
+                Assert.StartsWith("Could not find stored procedure 'dbo.Stub_NoExiste'.", unknown.Message);
+                Assert.Equal(2812, unknown.Number);
+                var missing = Assert.Throws<SqlException>(() => Select(connection, "Select * From dbo.Stub_NoHay"));
+                Assert.Contains("Stub_NoHay", missing.Message, StringComparison.OrdinalIgnoreCase);
+                Assert.Equal(1, Select(connection, "Select 1").Rows[0][0]);
+            }
+        }
+    }
+}
