@@ -41,11 +41,21 @@ Public Enum EReciboCuentasContables
     CuentaBancariaDeposito
     Comision
     Retension
+    ''' <summary>The general ledger account, looked up like Efectivo (part 006 TDeposito.DameCuenta).</summary>
+    CTACONTABLE
+    ' Other names the callers use for the members above.
+    CUENTABANCARIA = CuentaBancariaDeposito
+    Banco_Deposito = CuentaBancariaDeposito
+    Tarjeta_Comision = Comision
+    Tarjeta_Retencion = Retension
 End Enum
 
 Public Enum EstadoIncidencia
     Ingreso
     Salida
+    ' Other names part 011 (TIncidencia) uses: an open record (entry without exit) and a closed one.
+    Activo = Ingreso
+    Inactivo = Salida
 End Enum
 
 Public Enum EmailFormat
@@ -60,6 +70,13 @@ Public Enum TSubTipoConsecutivo
     ND
     NC
     AN
+    ' The counters part 011 reads by member name (TCaja.Obtener_Factura_Numero compares the
+    ' text with ToString), so each is a member of its own and not another name of the codes above.
+    Ticket = 6
+    CreditoFiscal = 7
+    Devolucion = 8
+    Nota = 9
+    Anulacion = 10
 End Enum
 
 '07/10/2014
@@ -117,7 +134,111 @@ Public Enum TParam
     IdyCadena
     NombreExacto = 39
     CodigoExacto
+    ''' <summary>A date-range filter (FechaDesde to FechaHasta).</summary>
+    Fecha = 41
+    ' Filters the part 011 catalogues test that stand for no member above (values follow on from 41).
+    NumeroCertificado = 42
+    Nombre_Estado = 43
+    Cliente_Nombre_Activo_Cadenas = 44
+    Nombre_Carne = 45
+    Rep_Convenio = 46
+    Filtro25 = 47
+    Marca = 48
+    PalabraClave = 49
+    TipoMovVentas = 50
+    TipoMovIngresoOrden = 51
+    Full = 52
+    Reducido = 53
+    Tipo_Unidad = 54
+    DiferentesDe = 55
+    ' Other names the part 011 catalogues use for the members above.
+    PorId = Codigo
+    ByID = Codigo
+    _Id = Codigo
+    _Codigo = Codigo
+    pId = Codigo
+    ParamId = Codigo
+    param_Codigo = Codigo
+    Filter_Id = Codigo
+    Campo_Id = Codigo
+    ClaveId = Codigo
+    Clave = Codigo
+    ClavePrimaria = Codigo
+    ClaveInt = Codigo
+    Key = Codigo
+    Id_String = Codigo
+    Identificador = Codigo
+    Identificacion = Codigo
+    FiltroCodigo = Codigo
+    Fil_Cod = Codigo
+    iTarjetaCodigo = Codigo
+    Tarj_Id = Codigo
+    Indice = Codigo
+    NumericValue = Codigo
+    Numerico = Codigo
+    CodigoPrincipal = Codigo
+    Referencia = Codigo
+    parAnyo = Codigo
+    Articulo_Id = Codigo
+    Empresa_Id = Codigo
+    ParamFiltro = Codigo
+    PorNombre = Nombre
+    ByNombre = Nombre
+    _Nombre = Nombre
+    pNombre = Nombre
+    ParamNombre = Nombre
+    param_nombre = Nombre
+    parNombre = Nombre
+    Filter_Nombre = Nombre
+    CampoNombre = Nombre
+    FiltroNombre = Nombre
+    NombreFiltro = Nombre
+    Fil_Nom_Cod = Nombre
+    iTarjetaNombre = Nombre
+    Name = Nombre
+    Descripcion = Nombre
+    Description = Nombre
+    Filtro = Nombre
+    Objeto = Nombre
+    Articulo_Nombre = Nombre
+    Empresa_Nombre = Nombre
+    TextSecuence = Nombre
+    NombreSubDocumentoTipoCosecutivo = Nombre
+    CodigoNombre = IdyNombre
+    NombreConID = IdyNombre
+    ID_Nombre = IdyNombre
+    PorNombreEnMayuscula = IdyNombre
+    NombreCodigo = IdyNombre
+    Filter_ConvenioPorNombre = IdyNombre
+    ProductoId = IdyNombre
+    Consulta = IdyNombre
+    Cliente_Activo = Activo
+    CboVNV_Filtro = Activo
+    Activas = Activo
+    Acepta_Cheque = AcceptCheques
+    Cadenas = Cadena
+    Cadena_Nombre = CadenayNombre
+    ClienteFrecuente = Frecuente
+    Cliente_Tipo = TipoCliente
+    Cliente_Tipo_Activo_Nombre = TipoClienteyNombre
+    ClaveForanea = Sucursal
+    TextSecuenceNomArticulo = Articulo
+    Cod_Autorizador = Autorizador
+    ParamTipo = Empresa
+    Todos = Ninguno
+    SubCategoria2 = SubCategoria
+    SubCategoria4 = SubCategoria
+    ByEmpByProv = PorProveedor
+    ProveedorAgencia = PorProveedor
+    TipoMovIngresos = Tipo_Suma
+    TipoMovEgresos = Tipo_Resta
+    TipoMovTraslado = Tipo_Traslado
     Id = Codigo
+    Numero = Codigo
+    Valor = Nombre
+    ConFiltro = Nombre
+    FullName = Nombre
+    Recurso_Permitido = Recurso
 End Enum
 
 
@@ -126,6 +247,12 @@ Public Enum TTipoAnalisisCajas
     Activas_Cerradas
     Activas_Abiertas_Online
     Inactivas
+    ''' <summary>Active registers still open whose last heartbeat is at or past the timeout.</summary>
+    CajasOfflineZCortePendiente = 4
+    ' Other names part 011 uses for the members above.
+    CajasOfflinePOSAbierto = Activas_Abiertas_Offline
+    CajasOfflineZCorteListo = Activas_Cerradas
+    CajasInactivas = Inactivas
 End Enum
 
 Public Enum TTMes

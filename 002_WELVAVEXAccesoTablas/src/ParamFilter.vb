@@ -162,5 +162,11 @@ Public Class ParamFilter
     Public CentroDespacho As Integer
     Public Banco As Integer
     Public LoteNumero As String
+    Public Opcion_id As Integer
+    Public Fecha As Date
+    Public Todas As Boolean
+    Public TipoMovId As Integer
+    Public Monto_Factura As Double
+    Public Utiliza_Marcas_Comerciales As Boolean
 End Class
 End Namespace

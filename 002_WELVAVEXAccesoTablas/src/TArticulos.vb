@@ -918,6 +918,10 @@ Public Class TRegArticuloXCompra
         _Cantidad_Ult_Compra = 0
         _Fecha_Ult_Compra = CDate("1900/01/01")
     End Sub
+    ' Members part 011 (TArticuloXCompra) reads and writes.
+    Public Property Exceso_CEDI As Double
+    Public Property Existencia_CEDI As Double
+    Public Property MaximoExceso_CEDI As Double
 End Class
 
 ''' <summary>

@@ -17,6 +17,17 @@ Public MustInherit Class TManagerTable
     Protected Overridable Function GetNext_Identity() As Long
     End Function
 
+    ''' <summary>The largest pCampo in pTabla plus one; 1 when the table is empty or the query fails.</summary>
+    Public Function GetNext_Identity(ByVal pTabla As String, ByVal pCampo As String) As Integer
+        Dim Qry As New TQuery(_Transaccion.Conexion)
+        Qry.Selected(New TMax(New TField("A", pCampo), "Maximo"))
+        Qry.From(New TFrom(pTabla, "A"))
+        If Qry.Open() AndAlso Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
+            Return Qry.Data.Rows(0).Item("Maximo") + 1
+        End If
+        Return 1
+    End Function
+
     Protected Overridable Sub Record_Load()
     End Sub
     Public Overridable Function Insert() As Boolean
@@ -50,6 +61,13 @@ Public MustInherit Class TManagerTable
         End Set
     End Property
 
+    ''' <summary>The transaction the table's queries run on, under the name some tables read.</summary>
+    Public ReadOnly Property Transaccion() As TTransaction
+        Get
+            Return _Transaccion
+        End Get
+    End Property
+
     Public ReadOnly Property Eof() As Boolean
         Get
             Return _Eof
@@ -71,6 +89,10 @@ Public MustInherit Class TManagerTable
     End Sub
 
     Public Function EncriptarAES(ByVal Datos As String) As String
+        Return CifrarAES(Datos)
+    End Function
+
+    Friend Shared Function CifrarAES(ByVal Datos As String) As String
         Dim _Reijndael As New RijndaelManaged
         Dim _Hash_MD5 As New MD5CryptoServiceProvider
         Dim _Crypto_Tranformado As ICryptoTransform

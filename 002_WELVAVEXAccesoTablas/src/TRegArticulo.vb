@@ -9,7 +9,7 @@ Namespace WELVAVEX.AccesoTablas
 ''' Nothing in every string, zero in every number, False in every flag and 0001-01-01 in every date
 ''' until Initialize runs.
 ''' </summary>
-Public Class TRegArticulo
+Partial Public Class TRegArticulo
 
     Private _Emp_Id As Int32
     Private _Articulo_Id As String

@@ -1248,5 +1248,7 @@ Public Class TRegBodega
         _Existencia_Disponible = False
     End Sub
 
+    ' Members part 011 (TBodega) reads and writes.
+    Public Property Conversion_Automatica_Hijos_Padres As Boolean
 End Class
 End Namespace

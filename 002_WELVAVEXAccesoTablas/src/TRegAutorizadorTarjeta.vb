@@ -184,5 +184,7 @@ Public Class TRegAutorizadorTarjeta
         _Autorizador_Tipo = ""
         _Autorizador_Country_Code = 0
     End Sub
+    ' Members part 011 (TAutorizadorTarjeta) reads and writes.
+    Public Property Monto_Minimo_Voucher As Double
 End Class
 End Namespace

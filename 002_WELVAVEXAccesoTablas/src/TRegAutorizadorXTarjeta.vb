@@ -127,5 +127,8 @@ Public Class TRegAutorizadorXTarjeta
         _AxT_Retencion_IVA = 0
     End Sub
 
+    ' Members part 011 (TAutorizadorXTarjeta) reads and writes.
+    Public Property AxT_IVAComision As Double
+    Public Property AxT_RetencionIV As Double
 End Class
 End Namespace

@@ -14,6 +14,8 @@ Public Class TRegBitTablaBorrar
 
     Private _Tabla_Nombre As String
     Private _Consecutivo As Long
+    Private _Bit_Id As Long
+    Private _Tabla_Fec_Borra As Date
 
 
 #End Region
@@ -35,6 +37,24 @@ Public Class TRegBitTablaBorrar
         End Get
         Set(ByVal valor As Long)
             _Consecutivo = valor
+        End Set
+    End Property
+
+    Public Property Bit_Id() As Long
+        Get
+            Return _Bit_Id
+        End Get
+        Set(ByVal valor As Long)
+            _Bit_Id = valor
+        End Set
+    End Property
+
+    Public Property Tabla_Fec_Borra() As Date
+        Get
+            Return _Tabla_Fec_Borra
+        End Get
+        Set(ByVal valor As Date)
+            _Tabla_Fec_Borra = valor
         End Set
     End Property
 

@@ -459,5 +459,8 @@ Public Class TRegCadena
     End Sub
 #End Region
 
+    ' Members part 011 (TCadena) reads and writes.
+    Public Property Es_Pie As Boolean
+    Public Property Imagen_Logo_Pie_Path As String
 End Class
 End Namespace

@@ -469,5 +469,8 @@ Public Class TRegCaja
     End Sub
 #End Region
 
+    ' Members part 011 (TCaja) reads and writes.
+    Public Property Bodega_Apartado As Integer
+    Public Property Transaccion_Ficohsa As Boolean
 End Class
 End Namespace

@@ -791,5 +791,12 @@ Public Class TRegCliente
         Me._Socio_Id = 0
 
     End Sub
+    ' Members part 011 (TCliente) reads and writes.
+    Public Property Cliente_Dato_Tributario_Vacio As Boolean
+    Public Property Desc_FactContado As Double
+    Public Property Desc_FactCredito As Double
+    Public Property Nivel1_Id As Integer
+    Public Property Nivel2_Id As Integer
+    Public Property PlazoValidezCotizacion As Integer
 End Class
 End Namespace

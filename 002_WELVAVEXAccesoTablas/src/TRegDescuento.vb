@@ -356,5 +356,7 @@ Public Class TRegDescuento
         _Aplica_Volumen = Nothing
         _Aplica_Tipo_Cliente = Nothing
     End Sub
+    ' Members part 011 (TDescuento) reads and writes.
+    Public Property Aplica_Marca_Comercial As Boolean
 End Class
 End Namespace

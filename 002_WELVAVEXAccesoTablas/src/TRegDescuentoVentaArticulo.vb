@@ -77,5 +77,7 @@ Public Class TRegDescuentoVentaArticulo
         _Porcentaje = 0
     End Sub
 
+    ' Members part 011 (TDescuentoVentaArticulo) reads and writes.
+    Public Property Articulo_Nombre As String
 End Class
 End Namespace

@@ -197,6 +197,12 @@ Namespace WELVAVEX.AccesoTablas
             _Rol_Id = 0
 
         End Sub
+    ' Members part 011 (TEmpresa) reads and writes.
+    Public Property Emp_Actividad_Economica As String
+    Public Property Emp_Codigo_Establecimiento_MH As String
+    Public Property Emp_Tipo_Establecimiento As Integer
+    Public Property Nivel1_Id As Integer
+    Public Property Nivel2_Id As Integer
     End Class
 
 End Namespace

@@ -126,5 +126,8 @@ Public Class TRegFE_Identificacion_Tributaria
     End Sub
 
 
+    ' Members part 011 (TFE_Identificacion_Tributaria) reads and writes.
+    Public Property Actividad_Economica As String
+    Public Property EMail_CC As String
 End Class
 End Namespace

@@ -91,5 +91,7 @@ Public Class TRegFormatoIdentificacion
         Me._Extranjero = False
         Me._Fec_Actualiza = "1900/01/01"
     End Sub
+    ' Members part 011 (TFormatoIdentificacion) reads and writes.
+    Public Property ValidarAPI As Boolean
 End Class
 End Namespace

@@ -106,5 +106,12 @@ Public Class TRegIncidencia
         _Fecha_Salida = CDate("1900/01/01")
     End Sub
 
+    ' Members part 011 (TIncidencia) reads and writes.
+    Public Property Caja As Integer
+    Public Property Empleado_Id As Integer
+    Public Property Modulo As Integer
+    Public Property Param_Modulo As Integer
+    Public Property Param_Usuario As String
+    Public Property Tipo_Validacion As Integer
 End Class
 End Namespace

@@ -53,5 +53,9 @@ Public Class TRegLaboratorioDescuentoVenta
 
     End Sub
 
+    ' Members part 011 (TLaboratorioDescuentoVenta) reads and writes.
+    Public Property AcumulaMonedero As Boolean
+    Public Property Cliente_Id As Integer
+    Public Property RequiereRequisitos As Boolean
 End Class
 End Namespace

@@ -177,5 +177,23 @@ Public Class TRegMonederoPlan
 
 #End Region
 
+    ' Members part 011 (TMonederoPlan) reads and writes.
+    Public Property Acumula_FP_Monedero As Boolean
+    Public Property Aplica_Cliente As Boolean
+    Public Property Aplica_Validacion_Edad As Boolean
+    Public Property Dia1 As Boolean
+    Public Property Dia2 As Boolean
+    Public Property Dia3 As Boolean
+    Public Property Dia4 As Boolean
+    Public Property Dia5 As Boolean
+    Public Property Dia6 As Boolean
+    Public Property Dia7 As Boolean
+    Public Property Dias_Inactividad As Integer
+    Public Property Edad_Minima_Permitida As Integer
+    Public Property Hora_Final As Date
+    Public Property Hora_Inicio As Date
+    Public Property Marca_Comercial_Id As Integer
+    Public Property Monto_Maximo_Acumulado As Double
+    Public Property Valida_Numero_Tarjeta As Boolean
 End Class
 End Namespace

@@ -67,5 +67,7 @@ Public Class TRegMonederoPlanArticulo
 
     End Sub
 
+    ' Members part 011 (TMonederoPlanArticulo) reads and writes.
+    Public Property Articulo_Nombre As String
 End Class
 End Namespace

@@ -64,5 +64,7 @@ Public Class TRegMonederoPlanArticuloExcluido
         _Fec_Actualizacion = "1900/01/01"
         _Consecutivo = 0
     End Sub
+    ' Members part 011 (TMonederoPlanArticuloExcluido) reads and writes.
+    Public Property Articulo_Nombre As String
 End Class
 End Namespace

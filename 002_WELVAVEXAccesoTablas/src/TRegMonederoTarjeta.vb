@@ -258,5 +258,27 @@ Public Class TRegMonederoTarjeta
 
 #End Region
 
+    ' Members part 011 (TMonederoTarjeta) reads and writes.
+    Public Property Celular As String
+    Public Property Email As String
+    Public Property Fecha_Nacimiento As Date
+    Public Property FormatoId As Integer
+    Public Property Genero As String
+    Public Property Identificacion As String
+    Public Property MonederoTarj_Caja_Act As Integer
+    Public Property MonederoTarj_Suc_Act As Integer
+    Public Property MonederoTarj_Usuario_Act As String
+    Public Property Monedero_Nombre As String
+    Public Property Monto_Maximo_Acumulado As Double
+    Public Property Nivel1_Id As Integer
+    Public Property Nivel2_Id As Integer
+    Public Property Nivel3_Id As Integer
+    Public Property Nivel4_Id As Integer
+    Public Property Numero_Formulario As String
+    Public Property Primer_Apellido As String
+    Public Property Primer_Nombre As String
+    Public Property Segundo_Apellido As String
+    Public Property Segundo_Nombre As String
+    Public Property Telefono As String
 End Class
 End Namespace

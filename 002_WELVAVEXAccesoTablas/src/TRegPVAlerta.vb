@@ -152,6 +152,8 @@ Public Class TRegPVAlerta
         _Mensaje = CType("", String)
         _Incluir_Bitacora_Venta = CType(False, Boolean)
     End Sub
+    ' Members part 011 (TPVAlerta) reads and writes.
+    Public Property Tipo_Alerta_Id As Integer
 End Class
 
 

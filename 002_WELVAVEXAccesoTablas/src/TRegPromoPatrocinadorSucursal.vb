@@ -78,5 +78,7 @@ Public Class TRegPromoPatrocinadorSucursal
 
     End Sub ' Initialize
 
+    ' Members part 011 (TPromoPatrocinadorSucursal) reads and writes.
+    Public Property Id As Integer
 End Class
 End Namespace

@@ -195,5 +195,8 @@ Public Class TRegPromocionCupon
         _Dia7 = False
         _Fec_Actualizacion = New DateTime(1900, 1, 1)
     End Sub
+    ' Members part 011 (TPromocionCupon) reads and writes.
+    Public Property Promocion_Aplica_Cliente As Boolean
+    Public Property Promocion_Aplica_Tipo_Cliente As Boolean
 End Class
 End Namespace

@@ -292,5 +292,34 @@ Public Class TRegPromocionPatrocinadorCupon
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCupon) reads and writes.
+    Public Sub Initialize()
+        _Emp_Id = 0
+        _Promocion_Id = 0
+        _Nombre = ""
+        _Monto_Cupon = 0
+        _Monto_Genera_Cupon = 0
+        _Politica_Cupon = 0
+        _Fecha_Inicio = CDate("1900/01/01")
+        _Fecha_Final = CDate("1900/01/01")
+        _Hora_Inicio = CDate("1900/01/01")
+        _Hora_Final = CDate("1900/01/01")
+        _Fecha_Limite_Uso = CDate("1900/01/01")
+        _Dia1 = False
+        _Dia2 = False
+        _Dia3 = False
+        _Dia4 = False
+        _Dia5 = False
+        _Dia6 = False
+        _Dia7 = False
+        _Aplica_Venta_Monedero = False
+        _Aplica_Tipo_Cliente = False
+        _Aplica_Marca_Comercial = False
+        _Acumula_Monedero_Redimir_Cupon = False
+        _Monedero_Multiplica_Cupon = False
+        _Factor_Multiplica_Monedero = 0
+        _Activa = False
+        _Fec_Actualizacion = CDate("1900/01/01")
+    End Sub
 End Class
 End Namespace

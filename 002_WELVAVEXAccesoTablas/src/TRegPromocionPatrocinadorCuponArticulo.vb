@@ -85,5 +85,15 @@ Public Class TRegPromocionPatrocinadorCuponArticulo
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCuponArticulo) reads and writes.
+    Public Sub Initialize()
+        _Id = 0
+        _Emp_Id = 0
+        _Promocion_Id = 0
+        _Articulo_Id = ""
+        _Articulo_Nombre = ""
+        _Factor_Multiplicador = 0
+        _Fec_Actualizacion = CDate("1900/01/01")
+    End Sub
 End Class
 End Namespace

@@ -75,5 +75,14 @@ Public Class TRegPromocionPatrocinadorCuponArticuloCanje
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCuponArticuloCanje) reads and writes.
+    Public Sub Initialize()
+        _Id = 0
+        _Promocion_Id = 0
+        _Articulo_Id = ""
+        _Articulo_Nombre = ""
+        _Monto_Maximo_Cupones = 0
+        _Fec_Actualizacion = CDate("1900/01/01")
+    End Sub
 End Class
 End Namespace

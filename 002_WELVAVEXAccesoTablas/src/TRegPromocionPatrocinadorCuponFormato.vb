@@ -96,5 +96,16 @@ Public Class TRegPromocionPatrocinadorCuponFormato
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCuponFormato) reads and writes.
+    Public Sub Initialize()
+        _Id = 0
+        _Promocion_Id = 0
+        _Cupon_Encabezado = ""
+        _Cupon_Seccion1 = ""
+        _Cupon_Seccion2 = ""
+        _Cupon_PiePagina = ""
+        _Cupon_Imagen_Path = ""
+        _Fec_Actualizacion = CDate("1900/01/01")
+    End Sub
 End Class
 End Namespace

@@ -59,5 +59,13 @@ Public Class TRegPromocionPatrocinadorCuponMarcaComercial
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCuponMarcaComercial) reads and writes.
+    Public Sub Initialize()
+        _Id = 0
+        _Promocion_Id = 0
+        _Marca_Comercial = 0
+        _Marca_Comercial_Nombre = ""
+        _Fec_Actualizacion = CDate("1900/01/01")
+    End Sub
 End Class
 End Namespace

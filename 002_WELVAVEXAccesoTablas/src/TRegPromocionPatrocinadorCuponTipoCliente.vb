@@ -69,5 +69,14 @@ Public Class TRegPromocionPatrocinadorCuponTipoCliente
 
 #End Region
 
+    ' Members part 011 (TPromocionPatrocinadorCuponTipoCliente) reads and writes.
+    Public Sub Initialize()
+        _Id = 0
+        _Promocion_Id = 0
+        _Tipo_Cliente = 0
+        _Tipo_Cliente_Nombre = ""
+        _Fec_Actualizacion = CDate("1900/01/01")
+        _Activo = False
+    End Sub
 End Class
 End Namespace

@@ -75,5 +75,21 @@ Public Class TRegPromocionVolumen
         ' A reset volume promotion is inactive, so Activa has to be set explicitly.
         Me._Activa = False
     End Sub
+    ' Members part 011 (TPromocionVolumen) reads and writes.
+    Public Property Aplica_Cliente As Boolean
+    Public Property Aplica_Express As Boolean
+    Public Property Aplica_Monedero As Boolean
+    Public Property Aplica_Tipo_Cliente As Boolean
+    Public Property Dia1 As Boolean
+    Public Property Dia2 As Boolean
+    Public Property Dia3 As Boolean
+    Public Property Dia4 As Boolean
+    Public Property Dia5 As Boolean
+    Public Property Dia6 As Boolean
+    Public Property Dia7 As Boolean
+    Public Property Fecha_Final As Date
+    Public Property Fecha_Inicio As Date
+    Public Property Hora_Final As Date
+    Public Property Hora_Inicio As Date
 End Class
 End Namespace

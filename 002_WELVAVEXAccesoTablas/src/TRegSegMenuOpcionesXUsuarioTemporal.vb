@@ -55,6 +55,7 @@ Public Class TRegSegMenuOpcionesXUsuarioTemporal
     ''' table columns.
     ''' </summary>
     Private _Opcion_Documento_Validar As String
+    Private _Opcion_Comentario As String
 
     'Propiedades de la tabla
 
@@ -213,6 +214,16 @@ Public Class TRegSegMenuOpcionesXUsuarioTemporal
         End Set
     End Property
 
+    ' 018 Opcion_Comentario varchar(500)
+    Public Property Opcion_Comentario() As String
+        Get
+            Return _Opcion_Comentario
+        End Get
+        Set(ByVal Value As String)
+            _Opcion_Comentario = Value
+        End Set
+    End Property
+
     ''' <summary>
     ''' Resets ids to 0, strings to empty and all three dates to 1 January 1900, so an unfilled
     ''' record shows that date rather than DateTime's year-1 default.
@@ -237,6 +248,7 @@ Public Class TRegSegMenuOpcionesXUsuarioTemporal
         _Opcion_Fec_Autoriza = "1900/01/01"
         _Opcion_Fec_Actualiza = "1900/01/01"
         _Opcion_Documento_Validar = ""
+        _Opcion_Comentario = ""
     End Sub
 End Class
 End Namespace

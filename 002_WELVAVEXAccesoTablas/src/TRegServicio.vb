@@ -94,5 +94,23 @@ Public Class TRegServicio
         _Devuelve_IVA = False
     End Sub
 
+    ' Members part 011 (TServicio) reads and writes.
+    Public Property Donacion As Boolean
+    Public Property Express As Boolean
+        Get
+            Return _Tipo_Express
+        End Get
+        Set(value As Boolean)
+            _Tipo_Express = value
+        End Set
+    End Property
+    Public Property Punto_Venta As Boolean
+        Get
+            Return _Tipo_Punto_Venta
+        End Get
+        Set(value As Boolean)
+            _Tipo_Punto_Venta = value
+        End Set
+    End Property
 End Class
 End Namespace

@@ -178,5 +178,9 @@ Public Class TRegSubDocumento
         _GeneraFE = False
     End Sub
 
+    ' Members part 011 (TSubDocumento) reads and writes.
+    Public Property DevuelveFP As Boolean
+    Public Property Solicita_Identificacion As Boolean
+    Public Property Solicita_Identificacion_Monto As Boolean
 End Class
 End Namespace

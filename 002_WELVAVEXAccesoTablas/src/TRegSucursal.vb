@@ -575,5 +575,8 @@ Public Class TRegSucursal
         Me._Latitud = ""
         Me._Longitud = ""
     End Sub
+    ' Members part 011 (TSucursal) reads and writes.
+    Public Property Direccion_FE As String
+    Public Property Eco_TipoMenu As Integer
 End Class
 End Namespace

@@ -71,6 +71,12 @@ Public Class TRegTipoCliente
         _Precio = 0
     End Sub
 
+    ' Members part 011 (TTipoCliente) reads and writes.
+    Public Property Cobrar_Flete_Facturas_Monto As Double
+    Public Property Desc_FactContado As Double
+    Public Property Desc_FactCredito As Double
+    Public Property Obliga_Cargar_Monedero As Boolean
+    Public Property Solicita_Permiso_Facturar As Boolean
 End Class
 
 End Namespace

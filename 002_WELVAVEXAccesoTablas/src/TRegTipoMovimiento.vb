@@ -124,5 +124,7 @@ Public Class TRegTipoMovimiento
         _Tipo_Mov_Merma = False
     End Sub
 
+    ' Members part 011 (TTipoMovimiento) reads and writes.
+    Public Property Activo As Boolean
 End Class
 End Namespace

@@ -373,5 +373,7 @@ Public Class TRegsckTarjeta_Autorizada
         _MerchantID = String.Empty
         _NumeroMerchantID = String.Empty
     End Sub
+    ' Members part 011 (TsckTarjeta_Autorizada) reads and writes.
+    Public Property Modo_Entrada As Integer
 End Class
 End Namespace

@@ -50,6 +50,16 @@ Public Enum TTipoDoc
     Recibo_Servicio = 10
     Dev_Recibo_Servicio = 11
     Recibo_Credito = 12
+    ''' <summary>A receipt cancelled at the register (part 016 queues it under the cancellation close).</summary>
+    Recibo_Anulado = 13
+    ''' <summary>A spare-parts sale, listed together with Factura in the SAP invoice staging (part 006).</summary>
+    Repuesto = 14
+    ' Other names the callers use for the members above.
+    ReciboCC = Recibo
+    ReciboCAJ = Recibo
+    ReciboANCAJ = Recibo_Anulado
+    Factura = Factura_Contado
+    Credito_Venta = Factura_Credito
 End Enum
 
 Public Enum tipoFactura
@@ -81,6 +91,11 @@ Public Enum TTipoInterfaz
     SAP_Interfaz
     SAP_DI
     Saint
+    Sage
+    GBO
+    Movex
+    SyspacBusiness
+    QuickBooksOnline
 End Enum
 
 ''' <summary>
@@ -92,6 +107,10 @@ Public Enum Tipo_Mov_Clasificacion
     Resta
     Traslado
     Costo
+    ' The classes the part 011 movement-type catalogue lists by (TTipoMovimiento.List).
+    Normal = 4
+    Orden = 5
+    Venta = 6
 End Enum
 
 ''' <summary>
@@ -112,6 +131,16 @@ Public Enum TTipo_Suc
     Corporativa = 0
     Franquicia
     Simplificado
+    ' The kinds of branch part 011 lists by (TSucursal.List_x_Tipo, TImpuesto, TArticuloXSucursal).
+    Administrativa = 3
+    Operativa = 4
+    CEDI = 5
+    Cabina = 6
+    Impresora = 7
+    ' The names TSucursal.List_x_Tipo_Traslado uses for the same kinds.
+    _Central = Administrativa
+    _Cadena = Operativa
+    _Punto = CEDI
 End Enum
 
 ''' <summary>
@@ -534,6 +563,8 @@ End Enum
 Public Enum TipoPreguntas
     NivelCalidad
     Sino
+    ''' <summary>A question answered by picking one of its options (part 011 Tpreguntas).</summary>
+    Opcion = 2
 End Enum
 
 ''' <summary>
@@ -556,6 +587,9 @@ Public Enum TipoDocumento
     ''' Sits apart from the 0 to 9 run, so a range test such as value &lt;= 9 leaves it out.
     ''' </summary>
     Recibo_Transferencia = 90
+    ' Other names the callers use for the members above (receivable invoices are credit invoices).
+    Facturas = Facturacion_Credito
+    Devoluciones = Devolucion
 End Enum
 
 Public Enum TipoOperacionFile
@@ -581,6 +615,11 @@ Public Enum TTipoRecibo
     CuentasPorCobrar = 2
     Servicio = 3
     Credito = 4
+    ''' <summary>The receipts part 016 lists in its receipt search.</summary>
+    Compra = 5
+    ' Other names the callers use for the members above.
+    CuentasXCobrar = CuentasPorCobrar
+    TipoCredito = Credito
 End Enum
 
 ''' <summary>

@@ -53,7 +53,7 @@ namespace WELVAVEX.Seguridad
                 DtsUpd.Where(new TField("Longitud"), OperadoresFiltros.Igual, new TValue(Cols.Longitud));
                 if (DtsUpd.Execute() == false)
                 {
-                    Save_Msg(this, DtsUpd.MSG_Error, "Modificar");
+                    this.Save_Msg(DtsUpd.MSG_Error, "Modificar");
                     MsgError = DtsUpd.MSG_Error;
                     Result = false;
                 }
@@ -62,7 +62,7 @@ namespace WELVAVEX.Seguridad
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "Modificar");
+                this.Save_Msg(ex.Message, "Modificar");
                 MsgError = ex.Message;
                 return false;
             }
@@ -83,7 +83,7 @@ namespace WELVAVEX.Seguridad
                 DtsDel.Where(new TField("Longitud"), OperadoresFiltros.Igual, new TValue(Cols.Longitud));
                 if (DtsDel.Execute() == false)
                 {
-                    Save_Msg(this, DtsDel.MSG_Error, "Eliminar");
+                    this.Save_Msg(DtsDel.MSG_Error, "Eliminar");
                     MsgError = DtsDel.MSG_Error;
                     Result = false;
                 }
@@ -92,7 +92,7 @@ namespace WELVAVEX.Seguridad
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "Eliminar");
+                this.Save_Msg(ex.Message, "Eliminar");
                 MsgError = ex.Message;
                 return false;
             }
@@ -129,17 +129,17 @@ namespace WELVAVEX.Seguridad
                         Record_Load();
                         return true;
                     }
-                    Save_Msg(this, "No se encontró el registro", "ListKey");
+                    this.Save_Msg("No se encontró el registro", "ListKey");
                     MsgError = "No se encontró el registro";
                     return false;
                 }
-                Save_Msg(this, DtsQuery.MSG_Error, "ListKey");
+                this.Save_Msg(DtsQuery.MSG_Error, "ListKey");
                 MsgError = DtsQuery.MSG_Error;
                 return false;
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "ListKey");
+                this.Save_Msg(ex.Message, "ListKey");
                 MsgError = ex.Message;
                 return false;
             }
@@ -170,7 +170,7 @@ namespace WELVAVEX.Seguridad
                 
                 if (DtsIns.Execute() == false)
                 {                    
-                    Save_Msg(this, DtsIns.MSG_Error, "Guardar");
+                    this.Save_Msg(DtsIns.MSG_Error, "Guardar");
                     MsgError = DtsIns.MSG_Error;
                     Result = false;
                 }
@@ -179,7 +179,7 @@ namespace WELVAVEX.Seguridad
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "Guardar");
+                this.Save_Msg(ex.Message, "Guardar");
                 MsgError = ex.Message;
                 return false;
             }
@@ -220,13 +220,13 @@ namespace WELVAVEX.Seguridad
                     MsgError = "No hay datos por mostrar";
                     return false;
                 }
-                Save_Msg(this, DtsQuery.MSG_Error, "Listar");
+                this.Save_Msg(DtsQuery.MSG_Error, "Listar");
                 MsgError = DtsQuery.MSG_Error;
                 return false;
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "Listar");
+                this.Save_Msg(ex.Message, "Listar");
                 MsgError = ex.Message;
                 return false;
             }
@@ -299,7 +299,7 @@ namespace WELVAVEX.Seguridad
             }
             catch (Exception ex)
             {
-                Save_Msg(this, ex.Message, "Next_Identity");
+                this.Save_Msg(ex.Message, "Next_Identity");
                 MsgError = ex.Message;
                 return -1;
             }

@@ -231,9 +231,9 @@ namespace WELVAVEX.Seguridad
                 {
                     mConsulta.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
-                if (pParam.Usuario_Id > 0)
+                if (pParam.Usuario > 0)
                 {
-                    mConsulta.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pParam.Usuario_Id));
+                    mConsulta.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pParam.Usuario));
                 }
                 if (mConsulta.Open())
                 {

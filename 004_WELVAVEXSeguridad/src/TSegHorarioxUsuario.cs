@@ -189,9 +189,9 @@ namespace WELVAVEX.Seguridad
                 mConsulta.Selected(new TField("A", "HxU_Fec_Actualizacion"));
                 mConsulta.From(new TFrom("Seg_Horario_x_Usuario", "A", true));
 
-                if (pParam.Usuario_Id > 0)
+                if (pParam.Usuario > 0)
                 {
-                    mConsulta.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pParam.Usuario_Id));
+                    mConsulta.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pParam.Usuario));
                 }
                 if (pParam.Id > 0)
                 {

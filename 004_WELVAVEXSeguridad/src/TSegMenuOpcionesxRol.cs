@@ -195,13 +195,13 @@ namespace WELVAVEX.Seguridad
                 TSql.From(new TFrom("Seg_Menu_Opciones_x_Rol", "A", true));
                 // A filter value of zero or less means "no filter" on that column, so a parameter
                 // with every field at zero lists the whole table.
-                if (pParam.Modulo_Id > 0)
+                if (pParam.Modulo > 0)
                 {
-                    TSql.Where(new TField("A", "Modulo_Id"), OperadoresFiltros.Igual, new TValue(pParam.Modulo_Id));
+                    TSql.Where(new TField("A", "Modulo_Id"), OperadoresFiltros.Igual, new TValue(pParam.Modulo));
                 }
-                if (pParam.Menu_id > 0)
+                if (pParam.Menu > 0)
                 {
-                    TSql.Where(new TField("A", "Menu_Id"), OperadoresFiltros.Igual, new TValue(pParam.Menu_id));
+                    TSql.Where(new TField("A", "Menu_Id"), OperadoresFiltros.Igual, new TValue(pParam.Menu));
                 }
                 if (pParam.Opcion_id > 0)
                 {

@@ -36,10 +36,10 @@ namespace WELVAVEX.Seguridad
 				// permission row.
 				Qy.SetValue("Opcion_Fec_Actualizacion", new TGetDate());
 
-				Qy.Where(new TField("Modulo_Id"), OperadoresFiltros.igual, new TValue(Cols.Modulo_Id));
-				Qy.Where(new TField("Menu_Id"), OperadoresFiltros.igual, new TValue(Cols.Menu_Id));
-				Qy.Where(new TField("Opcion_Id"), OperadoresFiltros.igual, new TValue(Cols.Opcion_Id));
-				Qy.Where(new TField("Usuario_Id"), OperadoresFiltros.igual, new TValue(Cols.Usuario_Id));
+				Qy.Where(new TField("Modulo_Id"), OperadoresFiltros.Igual, new TValue(Cols.Modulo_Id));
+				Qy.Where(new TField("Menu_Id"), OperadoresFiltros.Igual, new TValue(Cols.Menu_Id));
+				Qy.Where(new TField("Opcion_Id"), OperadoresFiltros.Igual, new TValue(Cols.Opcion_Id));
+				Qy.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
 
 				if (!Qy.Execute())
 				{
@@ -67,10 +67,10 @@ namespace WELVAVEX.Seguridad
 				var Qy = new TDelete(_Transaccion.Conexion);
 				Qy.Table = "Seg_Menu_Opciones_x_Usuario";
 
-				Qy.Where(new TField("Modulo_Id"), OperadoresFiltros.igual, new TValue(Cols.Modulo_Id));
-				Qy.Where(new TField("Menu_Id"), OperadoresFiltros.igual, new TValue(Cols.Menu_Id));
-				Qy.Where(new TField("Opcion_Id"), OperadoresFiltros.igual, new TValue(Cols.Opcion_Id));
-				Qy.Where(new TField("Usuario_Id"), OperadoresFiltros.igual, new TValue(Cols.Usuario_Id));
+				Qy.Where(new TField("Modulo_Id"), OperadoresFiltros.Igual, new TValue(Cols.Modulo_Id));
+				Qy.Where(new TField("Menu_Id"), OperadoresFiltros.Igual, new TValue(Cols.Menu_Id));
+				Qy.Where(new TField("Opcion_Id"), OperadoresFiltros.Igual, new TValue(Cols.Opcion_Id));
+				Qy.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
 
 				if (!Qy.Execute())
 				{
@@ -106,10 +106,10 @@ namespace WELVAVEX.Seguridad
 				Qy.Selected(new TValue("", "Opcion_Nombre"));
 
 				Qy.From(new TFrom("Seg_Menu_Opciones_x_Usuario", "A"));
-                Qy.Where(new TField("A","Modulo_Id"), OperadoresFiltros.igual, new TValue(Cols.Modulo_Id));
-                Qy.Where(new TField("A","Menu_Id"), OperadoresFiltros.igual, new TValue(Cols.Menu_Id));
-                Qy.Where(new TField("A","Opcion_Id"), OperadoresFiltros.igual, new TValue(Cols.Opcion_Id));
-                Qy.Where(new TField("A","Usuario_Id"), OperadoresFiltros.igual, new TValue(Cols.Usuario_Id));
+                Qy.Where(new TField("A","Modulo_Id"), OperadoresFiltros.Igual, new TValue(Cols.Modulo_Id));
+                Qy.Where(new TField("A","Menu_Id"), OperadoresFiltros.Igual, new TValue(Cols.Menu_Id));
+                Qy.Where(new TField("A","Opcion_Id"), OperadoresFiltros.Igual, new TValue(Cols.Opcion_Id));
+                Qy.Where(new TField("A","Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
 
                 if (Qy.Open())
 	            {
@@ -190,24 +190,24 @@ namespace WELVAVEX.Seguridad
 				// Each key filter is applied only when its value is above zero, so zero or a
 				// negative value means that key is not filtered; all four at zero list the whole
 				// table.
-				if (pParam.Modulo_Id > 0)
+				if (pParam.Modulo > 0)
 				{
-				    Qy.Where(new TField("A","Modulo_Id"),OperadoresFiltros.igual,new TValue(pParam.Modulo_Id));
+				    Qy.Where(new TField("A","Modulo_Id"),OperadoresFiltros.Igual,new TValue(pParam.Modulo));
 				}
 
-				if (pParam.Menu_id > 0)
+				if (pParam.Menu > 0)
 				{
-				    Qy.Where(new TField("A","Menu_Id"),OperadoresFiltros.igual,new TValue(pParam.Menu_id));
+				    Qy.Where(new TField("A","Menu_Id"),OperadoresFiltros.Igual,new TValue(pParam.Menu));
 				}
 
 				if (pParam.Opcion_id > 0)
 				{
-				    Qy.Where(new TField("A","Opcion_Id"),OperadoresFiltros.igual,new TValue(pParam.Opcion_id));
+				    Qy.Where(new TField("A","Opcion_Id"),OperadoresFiltros.Igual,new TValue(pParam.Opcion_id));
 				}
 
-				if (pParam.Usuario_Id > 0)
+				if (pParam.Usuario > 0)
 				{
-				    Qy.Where(new TField("A","Usuario_Id"),OperadoresFiltros.igual,new TValue(pParam.Usuario_Id));
+				    Qy.Where(new TField("A","Usuario_Id"),OperadoresFiltros.Igual,new TValue(pParam.Usuario));
 				}
 				
 				if (Qy.Open())
@@ -270,10 +270,10 @@ namespace WELVAVEX.Seguridad
 					var Qd = new TDelete(_Transaccion.Conexion);
 					Qd.Table = "Seg_Menu_Opciones_x_Usuario";
 
-					Qd.Where(new TField("Modulo_Id"), OperadoresFiltros.igual, new TValue(pModuloId));
-					Qd.Where(new TField("Menu_Id"), OperadoresFiltros.igual, new TValue(pMenuID));
-					Qd.Where(new TField("Opcion_Id"), OperadoresFiltros.igual, new TValue(pOpcionID));
-					Qd.Where(new TField("Usuario_Id"), OperadoresFiltros.igual, new TValue(pUsuarioID));
+					Qd.Where(new TField("Modulo_Id"), OperadoresFiltros.Igual, new TValue(pModuloId));
+					Qd.Where(new TField("Menu_Id"), OperadoresFiltros.Igual, new TValue(pMenuID));
+					Qd.Where(new TField("Opcion_Id"), OperadoresFiltros.Igual, new TValue(pOpcionID));
+					Qd.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(pUsuarioID));
 
 					if (!Qd.Execute())
 					{
@@ -311,10 +311,10 @@ namespace WELVAVEX.Seguridad
 				// This is an inner join, so only options of the menu that the user has been
 				// granted come back; options without a grant row are left out.
 				var J1 = new TJoin(TTipoJoin.join, "Seg_Menu_Opciones_x_Usuario", "OU");
-				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.igual, new TField("MO", "Modulo_Id"));
-				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.igual, new TField("MO", "Menu_Id"));
-				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.igual, new TField("MO", "Opcion_Id"));
-				J1.Where(new TField("OU", "Usuario_Id"), OperadoresFiltros.igual, new TValue(pUsuarioID));
+				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
+				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
+				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, new TField("MO", "Opcion_Id"));
+				J1.Where(new TField("OU", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pUsuarioID));
 
 
 				var Qy = new TQuery(_Transaccion.Conexion);
@@ -329,7 +329,7 @@ namespace WELVAVEX.Seguridad
 				Qy.From(new TFrom("Seg_Menu_Opciones", "MO"));
 				Qy.From(J1);
 
-				Qy.Where(new TField("MO", "Menu_Id"), OperadoresFiltros.igual, new TValue(pMenuId));
+				Qy.Where(new TField("MO", "Menu_Id"), OperadoresFiltros.Igual, new TValue(pMenuId));
 
 				if (Qy.Open())
 				{
@@ -370,15 +370,15 @@ namespace WELVAVEX.Seguridad
 			{
 				// These are left joins, so every option of the module is a candidate even when the
 				// user has no grant row for it or its menu row is missing.
-				var J1 = new TJoin(TTipoJoin.leftjoin, "Seg_Menu_Opciones_x_Usuario", "OU");
-				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.igual, new TField("MO", "Modulo_Id"));
-				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.igual, new TField("MO", "Menu_Id"));
-				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.igual, new TField("MO", "Opcion_Id"));
-				J1.Where(new TField("OU", "Usuario_Id"), OperadoresFiltros.igual, new TValue(pUsuario_Id));
+				var J1 = new TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "OU");
+				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
+				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
+				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, new TField("MO", "Opcion_Id"));
+				J1.Where(new TField("OU", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pUsuario_Id));
 
-				var J2 = new TJoin(TTipoJoin.leftjoin, "Seg_Menu", "M");
-				J2.Where(new TField("M", "Modulo_Id"), OperadoresFiltros.igual, new TField("MO", "Modulo_Id"));
-				J2.Where(new TField("M", "Menu_Id"), OperadoresFiltros.igual, new TField("MO", "Menu_Id"));
+				var J2 = new TJoin(TTipoJoin.LeftJoin, "Seg_Menu", "M");
+				J2.Where(new TField("M", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
+				J2.Where(new TField("M", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
 
 		        var Qy = new TQuery(_Transaccion.Conexion);
 				Qy.Selected(new TField("MO","Modulo_Id"));
@@ -393,11 +393,11 @@ namespace WELVAVEX.Seguridad
 				Qy.From(J1);
 				Qy.From(J2);
 
-		        Qy.Where(new TField("MO", "Modulo_Id"), OperadoresFiltros.igual, new TValue(pModulo_Id));
+		        Qy.Where(new TField("MO", "Modulo_Id"), OperadoresFiltros.Igual, new TValue(pModulo_Id));
                 // The name filters use like, so the values passed in are matched as patterns.
                 Qy.Where(new TField("MO", "Opcion_Nombre"), OperadoresFiltros.like, new TConjunto(pOpcion_Nombre));
                 Qy.Where(new TField("M", "Menu_Nombre"), OperadoresFiltros.like, new TConjunto(pMenu_Nombre));
-                Qy.Where(new TField("OU","usuario_id"), OperadoresFiltros.igual, new TValue(pUsuario_Id));
+                Qy.Where(new TField("OU","usuario_id"), OperadoresFiltros.Igual, new TValue(pUsuario_Id));
 
 		        if (Qy.Open())
 				{

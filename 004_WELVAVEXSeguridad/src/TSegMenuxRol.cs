@@ -40,7 +40,7 @@ namespace WELVAVEX.Seguridad
                 bool flag = true;
                 TUpdate v = new TUpdate(_Transaccion.Conexion);
                 v.Table = Seg_Menu_x_Rol._NombreTabla;
-                v.SetValue(Seg_Menu_x_Rol.MxR_Fec_Actualizacion, new TValue(Cols.MxR_Fec_Actualizacion));
+                v.SetValue(Seg_Menu_x_Rol.MxR_Fec_Actualizacion, new TValue(Cols.Fec_Actualizacion));
                 v.Where(new TField(Seg_Menu_x_Rol.Modulo_Id), OperadoresFiltros.Igual, new TValue(Cols.Modulo_Id));
                 v.Where(new TField(Seg_Menu_x_Rol.Menu_Id), OperadoresFiltros.Igual, new TValue(Cols.Menu_Id));
                 v.Where(new TField(Seg_Menu_x_Rol.Rol_Id), OperadoresFiltros.Igual, new TValue(Cols.Rol_Id));
@@ -135,7 +135,7 @@ namespace WELVAVEX.Seguridad
 
         /// <summary>
         /// The update date comes from the server's clock, and any value in
-        /// Cols.MxR_Fec_Actualizacion is ignored.
+        /// Cols.Fec_Actualizacion is ignored.
         /// </summary>
         public bool Guardar()
         {
@@ -233,7 +233,7 @@ namespace WELVAVEX.Seguridad
             Cols.Modulo_Id = pItem.Field<Int16>(Seg_Menu_x_Rol.Modulo_Id);
             Cols.Menu_Id = pItem.Field<Int16>(Seg_Menu_x_Rol.Menu_Id);
             Cols.Rol_Id = pItem.Field<Int16>(Seg_Menu_x_Rol.Rol_Id);
-            Cols.MxR_Fec_Actualizacion = pItem.Field<DateTime>(Seg_Menu_x_Rol.MxR_Fec_Actualizacion);
+            Cols.Fec_Actualizacion = pItem.Field<DateTime>(Seg_Menu_x_Rol.MxR_Fec_Actualizacion);
 
             return Cols;
         }

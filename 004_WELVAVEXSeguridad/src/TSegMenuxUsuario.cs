@@ -125,7 +125,7 @@ namespace WELVAVEX.Seguridad
                 v.Into(Seg_Menu_x_Usuario.Menu_Id, new TValue(Cols.Menu_Id));
                 v.Into(Seg_Menu_x_Usuario.Rol_Id, new TValue(Cols.Rol_Id));
                 v.Into(Seg_Menu_x_Usuario.Usuario_Id, new TValue(Cols.Usuario_Id));
-                // The server sets the update date, and Cols.MxU_Fec_Actualizacion is ignored.
+                // The server sets the update date, and Cols.Fec_Actualizacion is ignored.
                 v.Into(Seg_Menu_x_Usuario.MxU_Fec_Actualizacion, new TGetDate());
                 if (!v.Execute())
                 {
@@ -318,7 +318,7 @@ namespace WELVAVEX.Seguridad
             Cols.Menu_Id = pItem.Field<Int16>(Seg_Menu_x_Usuario.Menu_Id);
             Cols.Rol_Id = pItem.Field<Int16>(Seg_Menu_x_Usuario.Rol_Id);
             Cols.Usuario_Id = pItem.Field<Int16>(Seg_Menu_x_Usuario.Usuario_Id);
-            Cols.MxU_Fec_Actualizacion = pItem.Field<DateTime>(Seg_Menu_x_Usuario.MxU_Fec_Actualizacion);
+            Cols.Fec_Actualizacion = pItem.Field<DateTime>(Seg_Menu_x_Usuario.MxU_Fec_Actualizacion);
 
             return Cols;
         }

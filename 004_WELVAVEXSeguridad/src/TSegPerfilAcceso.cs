@@ -66,7 +66,7 @@ namespace WELVAVEX.Seguridad
                     QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.was_equal_that, new TValue(pDescripcion));
                 }
 
-                QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), WELVAVEX.AccesoTablas.TipoOrden.Ascending);
+                QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascending);
 
                 if (QBusqueda.Open())
                 {
@@ -118,7 +118,7 @@ namespace WELVAVEX.Seguridad
                 QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.was_equal_that, new TValue(pDescripcion));
             }
 
-            QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), WELVAVEX.AccesoTablas.TipoOrden.Ascending);
+            QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascending);
 
             if (QBusqueda.Open())
             {
@@ -186,7 +186,7 @@ namespace WELVAVEX.Seguridad
             QUpdate.SetValue("PerfilAcceso_Activo", new TValue(pActivo));
             QUpdate.SetValue("Usuario_Modifica", new TValue(pUsuario_Modifica));
             QUpdate.SetValue("PerfilAcceso_Fecha_Modifica", new TGetDate());
-            QUpdate.Where(new TField("PerfilAcceso_ID"), TFilter.OperadoresFiltros.was_equal_that, new TValue(pId));
+            QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
 
             if (QUpdate.Execute())
             {
@@ -249,7 +249,7 @@ namespace WELVAVEX.Seguridad
                 // This update lands on the row that the last step deletes inside the same
                 // transaction.
                 QUpdate.SetValue("Usuario_Modifica", new TValue(pUsuario_Modifica));
-                QUpdate.Where(new TField("PerfilAcceso_ID"), TFilter.OperadoresFiltros.was_equal_that, new TValue(pId));
+                QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
 
                 if (QUpdate.Execute())
                 {
@@ -263,7 +263,7 @@ namespace WELVAVEX.Seguridad
 
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_MenuOpcionesXPerfil";
-                _Delete.Where(new TField("PerfilAcceso_ID"), TFilter.OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
 
                 if (_Delete.Execute())
                 {
@@ -279,7 +279,7 @@ namespace WELVAVEX.Seguridad
                 // carry over to the next one.
                 _Delete.Clear();
                 _Delete.Table = "Seg_MenuXPerfil";
-                _Delete.Where(new TField("PerfilAcceso_ID"), TFilter.OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
                 if (_Delete.Execute())
                 {
                     Rspta = true;
@@ -292,7 +292,7 @@ namespace WELVAVEX.Seguridad
 
                 _Delete.Clear();
                 _Delete.Table = "Seg_PerfilAcceso";
-                _Delete.Where(new TField("PerfilAcceso_ID"), TFilter.OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
 
                 if (_Delete.Execute())
                 {

@@ -46,11 +46,11 @@ namespace WELVAVEX.Seguridad
                 bool Rspta = true;
                 TUpdate QUpdate = new TUpdate(_Transaccion.Conexion);
                 QUpdate.Table = "Seg_Sucursal_x_Usuario";
-                QUpdate.SetValue("SxU_Fec_Actualizacion", new TValue(Cols.SxU_Fec_Actualizacion));
+                QUpdate.SetValue("SxU_Fec_Actualizacion", new TValue(Cols.Fec_Actualizacion));
 
-                QUpdate.Where(new TField("Usuario_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                QUpdate.Where(new TField("Emp_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                QUpdate.Where(new TField("Suc_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                QUpdate.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
+                QUpdate.Where(new TField("Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
+                QUpdate.Where(new TField("Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
 
                 if (!QUpdate.Execute())
                 {
@@ -79,9 +79,9 @@ namespace WELVAVEX.Seguridad
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_Sucursal_x_Usuario";
 
-                _Delete.Where(new TField("Usuario_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                _Delete.Where(new TField("Emp_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                _Delete.Where(new TField("Suc_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
+                _Delete.Where(new TField("Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
+                _Delete.Where(new TField("Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
 
                 if (!_Delete.Execute())
                 {
@@ -111,7 +111,7 @@ namespace WELVAVEX.Seguridad
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_Sucursal_x_Usuario";
 
-                _Delete.Where(new TField("Usuario_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
+                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
 
                 if (!_Delete.Execute())
                 {
@@ -147,9 +147,9 @@ namespace WELVAVEX.Seguridad
                 _Query.Selected(new TField("A", "SxU_Fec_Actualizacion"));
                 _Query.From(new TFrom("Seg_Sucursal_x_Usuario", "A", true));
 
-                _Query.Where(new TField("A", "Usuario_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                _Query.Where(new TField("A", "Emp_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                _Query.Where(new TField("A", "Suc_Id"), TFilter.OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                _Query.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
+                _Query.Where(new TField("A", "Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
+                _Query.Where(new TField("A", "Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
 
                 if (_Query.Open())
                 {
@@ -232,9 +232,9 @@ namespace WELVAVEX.Seguridad
                 QBusqueda.Selected(new TField("A", "SxU_Fec_Actualizacion"));
 
                 QBusqueda.From(new TFrom("Seg_Sucursal_x_Usuario", "A", true));
-                if (pParam.Usuario_Id > 0)
+                if (pParam.Usuario > 0)
                 {
-                    QBusqueda.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(pParam.Usuario_Id));
+                    QBusqueda.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(pParam.Usuario));
                 }
                 if (pParam.Empresa > 0)
                 {
@@ -312,7 +312,7 @@ namespace WELVAVEX.Seguridad
             Cols.Usuario_Id = pItem.Field<short>("Usuario_Id");
             Cols.Emp_Id = pItem.Field<short>("Emp_Id");
             Cols.Suc_Id = pItem.Field<short>("Suc_Id");
-            Cols.SxU_Fec_Actualizacion = pItem.Field<DateTime>("SxU_Fec_Actualizacion");
+            Cols.Fec_Actualizacion = pItem.Field<DateTime>("SxU_Fec_Actualizacion");
             return Cols;
         }
 

@@ -84,7 +84,7 @@ Public Class TFacturas
             If Param.TipoDoc = TTipoDoc.Factura Then
                 ' Asking for Factura also brings in Repuesto documents. Every other type is
                 ' matched exactly.
-                Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EN, New TConjunto(TTipoDoc.Factura.ToString & "," & TTipoDoc.Repuesto.ToString))
+                Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EN, New TConjunto(CInt(TTipoDoc.Factura).ToString & "," & CInt(TTipoDoc.Repuesto).ToString))
             Else
                 Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.IGUAL, New TValue(Param.TipoDoc))
             End If

@@ -51,6 +51,10 @@ Public Class TDateTOString
 		_NameCampo = ""
 		_DateFormat = pDateFormat
 	End Sub
+	''' <summary>The date alone, as yyyymmdd text.</summary>
+	Public Sub New(pExpression As TExpresion)
+		Me.New(pExpression, FormatoFechas.YYYYMMdd)
+	End Sub
 	Public Overrides Function Value(BD As TipoBaseDatos) As String
 		Return Fx(BD) & _NameCampo
 	End Function
@@ -164,6 +168,29 @@ Public Class TDateADD
 		If BD = TipoBaseDatos.MSSQL Then
 			' SQL Server order is DATEADD(part, amount, date); the part keyword comes from NombresPart.
 			Return "DateAdd(" & TDatePart.NombresPart(_DatePart) & ", " & _ExprCantidad.Fx(BD) & ", " & _Expr.Fx(BD) & ") "
+		Else
+			Return ""
+		End If
+	End Function
+End Class
+Public Class TDateDiff
+	Inherits TExpFunctions
+	Protected _DatePart As PartOfDate
+	Protected _ExprFin As TExpresion
+	Public Sub New(ExpInicio As TExpresion, ExpFin As TExpresion, DatePart As PartOfDate, NameCampo As String)
+		_Expr = ExpInicio
+		_ExprFin = ExpFin
+		_NameCampo = NameCampo
+		_DatePart = DatePart
+	End Sub
+	Public Overrides Function Value(BD As TipoBaseDatos) As String
+		Return Fx(BD) & _NameCampo
+	End Function
+
+	Public Overrides Function Fx(BD As TipoBaseDatos) As String
+		If BD = TipoBaseDatos.MSSQL Then
+			' SQL Server order is DATEDIFF(part, start, end): the count of part boundaries from start to end.
+			Return "DateDiff(" & TDatePart.NombresPart(_DatePart) & ", " & _Expr.Fx(BD) & ", " & _ExprFin.Fx(BD) & ") "
 		Else
 			Return ""
 		End If

@@ -181,6 +181,7 @@ Public Enum OperadoresFiltros
     Operador_Igual = Igual
     operadorIgualQue = Igual
     opIgual = Igual
+    opEquivalente = Igual
     opIgualQue = Igual
     oprIgual = Igual
     otIgual = Igual
@@ -201,6 +202,7 @@ Public Enum OperadoresFiltros
     Diferente_a = Diferente
     DiferenteA = Diferente
     DiferenteQue = Diferente
+    Diferente_De = Diferente
     different = Diferente
     Distinto = Diferente
     Distinto_Que = Diferente
@@ -365,6 +367,10 @@ Public Enum OperadoresFiltros
     Comp_Like = Parecido
     contener = Parecido
     Contenga = Parecido
+    Contenido_A = Parecido
+    Iniciando_Con = Parecido
+    Operador_Like = Parecido
+    Que_Contenga = Parecido
     Contiene = Parecido
     Contiene_el_texto = Parecido
     Empieza = Parecido
@@ -444,6 +450,7 @@ Public Enum OperadoresFiltros
     Incl = En
     Include = En
     Incluido = En
+    Que_Este_Incluido = En
     incluidoen = En
     InConjunto = En
     IsIn = En
@@ -720,4 +727,11 @@ End Enum
 Public Enum TCompara
     Igual = OperadoresFiltros.Igual
     Empieza_con = OperadoresFiltros.Parecido
+End Enum
+
+''' <summary>
+''' Part 016 passes this where an OperadoresFiltros is expected.
+''' </summary>
+Public Enum Comparacion
+    Igual = OperadoresFiltros.Igual
 End Enum

@@ -46,6 +46,13 @@ Namespace Global.WELVAVEX.Mensajes
             Return pExcepcion.Message
         End Function
 
+        ''' <summary>Save_Msg(ex) inside a class binds as Me.Save_Msg(ex): logged under the caller.</summary>
+        <Extension()>
+        Public Function Save_Msg(ByVal de As Object, ByVal pExcepcion As Exception) As String
+            Save_Msg(de, pExcepcion.Message, pExcepcion.Source)
+            Return pExcepcion.Message
+        End Function
+
         ''' <summary>
         ''' Logs every row of every table of the messages a point of sale sends, under its module.
         ''' Gives back "" when all were logged, else the error.

@@ -140,7 +140,8 @@ Public Class TWhere
     Protected _Valor3 As TStandarQuery
 
 
-    Public Sub New(ByVal Valor1 As TExpSimples, ByVal Comparacion As OperadoresFiltros, ByVal Valor2 As TExpSimples, Optional ByVal Valor3 As TStandarQuery = Nothing)
+    ''' <summary>A left-out operator means Igual.</summary>
+    Public Sub New(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing, Optional ByVal Valor3 As TStandarQuery = Nothing)
         _Valor1 = Valor1
         _Valor2 = Valor2
         _Valor3 = Valor3

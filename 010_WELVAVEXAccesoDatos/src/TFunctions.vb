@@ -321,6 +321,46 @@ End Class
 
 #End Region
 
+#Region "TTrim"
+
+Public Class TTrim
+    Inherits TExpFunctions
+
+#Region "Atributos"
+    Private _Exp As TExpresion
+#End Region
+
+#Region "Metodos"
+
+    Public Sub New(ByVal pExp As TExpresion)
+        MyBase.New()
+        _Exp = pExp
+        _NameCampo = ""
+    End Sub
+
+    Public Sub New(ByVal pExp As TExpresion, ByVal pNameCampo As String)
+        MyBase.New()
+        _Exp = pExp
+        _NameCampo = pNameCampo
+    End Sub
+
+    Public Overrides Function Value(ByVal BD As TipoBaseDatos) As String
+        Value = Fx(BD) + " " + _NameCampo
+    End Function
+    Public Overrides Function Fx(ByVal BD As TipoBaseDatos) As String
+        If BD = TipoBaseDatos.MSSQL Then
+            Fx = " LTRIM(RTRIM( " + _Exp.Fx(BD) + "))"
+        Else
+            Fx = " TRIM( " + _Exp.Fx(BD) + ")"
+        End If
+    End Function
+
+#End Region
+
+End Class
+
+#End Region
+
 #Region "TLength"
 
 Public Class TLength

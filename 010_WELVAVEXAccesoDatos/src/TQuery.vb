@@ -43,6 +43,10 @@ Public Class TQuery : Inherits TStandarQuery
     Public Overridable Sub Selected(ByVal Valor As TExpresion)
         _Select.Add(Valor)
     End Sub
+    ''' <summary>A column named by text alone.</summary>
+    Public Overridable Sub Selected(ByVal pCampo As String)
+        _Select.Add(New TField(pCampo))
+    End Sub
     Public Overridable Sub Selected(ByVal pAlias As String, ByVal pCampo As String, Optional ByVal pNombre As String = "")
         If pNombre = "" Then
             _Select.Add(New TField(pAlias, pCampo))
@@ -323,6 +327,13 @@ Public Class TStandarQuery : Inherits TSql
     End Sub
     Public Overridable Sub From(ByVal pTable As String, ByVal pAlias As String)
         _From.Add(New TFrom(pTable, pAlias))
+    End Sub
+    ''' <summary>A table without alias, or a subquery under an alias.</summary>
+    Public Overridable Sub From(ByVal pTable As String)
+        _From.Add(New TFrom(pTable))
+    End Sub
+    Public Overridable Sub From(ByVal pQuery As TQuery, ByVal pAlias As String)
+        _From.Add(New TFrom(pQuery, pAlias))
     End Sub
     Public Overridable Sub CrossApply(ByVal Query As TCrossApply)
         _CrossApply.Add(Query)

@@ -158,7 +158,7 @@ Partial Public Class TCXCRecibo
                     ' Without a financial interface the identifier is the document number; with
                     ' one it is the row's ID. Documento_SAP always takes ID regardless of this
                     ' setting.
-                    If pParamGen.Param.Interfaz_Financiera = TTipoInterfaz.Sin_Interfaz Then
+                    If pParamGen.Param.Interfaz_Financiera = TTipoInterfaz.Ninguna Then
                         secuencia.Into("NumDocDetalleIdent", New TValue(rowP("Numero")))
                     Else
                         secuencia.Into("NumDocDetalleIdent", New TValue(rowP("ID")))

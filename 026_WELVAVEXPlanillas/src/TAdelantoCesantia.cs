@@ -1,6 +1,5 @@
 using WELVAVEX.Mensajes;
 using WELVAVEX.AccesoDatos;
-using WELVAVEX.AccesoDatos.ExpresionSQL;
 using WELVAVEX.AccesoTablas;
 using System;
 using System.Data;
@@ -44,8 +43,8 @@ namespace WELVAVEX.Planillas
                 // A left join from the detail to its header, on company and id; the filters on
                 // header columns below still drop detail rows with no header.
                 TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "Pl_Encabezado_AdelantoCesantia", "I");
-                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TField("I", "empresa"));
-                tjHeader.Where(new TField("A", "id"), OperadoresFiltros.igual, new TField("I", "id"));
+                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                tjHeader.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "id"));
 
                 TQuery tqResultado = new TQuery(this._Transaccion.Conexion);
                 tqResultado.Selected(new TField("I", "Id"));
@@ -59,12 +58,12 @@ namespace WELVAVEX.Planillas
                 tqResultado.Selected(new TField("A", "Total_Cesantia"));
                 tqResultado.From(new TFrom("Pl_AdelantoCesantia", "A"));
                 tqResultado.From(tjHeader);
-                tqResultado.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                tqResultado.Where(new TField("A", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(tipoPlanilla));
+                tqResultado.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                tqResultado.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(tipoPlanilla));
                 // Narrows to one header id, so Record_Load keeps only the first returned row into
                 // cols.
-                tqResultado.Where(new TField("I", "ID"), OperadoresFiltros.igual, new TValue(pID));
+                tqResultado.Where(new TField("I", "ID"), OperadoresFiltros.Igual, new TValue(pID));
 
                 if (tqResultado.Open())
                 {
@@ -106,15 +105,15 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "Pl_Encabezado_AdelantoCesantia", "EA");
-                tjHeader.Where(new TField("EA", "empresa"), OperadoresFiltros.igual, new TField("DA", "empresa"));
-                tjHeader.Where(new TField("EA", "id"), OperadoresFiltros.igual, new TField("DA", "id"));
+                tjHeader.Where(new TField("EA", "empresa"), OperadoresFiltros.Igual, new TField("DA", "empresa"));
+                tjHeader.Where(new TField("EA", "id"), OperadoresFiltros.Igual, new TField("DA", "id"));
                 // The header must also share the employee's pay type, so a header of another pay
                 // type with the same id does not match.
-                tjHeader.Where(new TField("EA", "TipoPlanilla"), OperadoresFiltros.igual, new TField("E", "TipoPlanilla"));
+                tjHeader.Where(new TField("EA", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("E", "TipoPlanilla"));
 
                 TJoin DetalleAdelantoCesantia = new TJoin(TTipoJoin.LeftJoin, "Pl_AdelantoCesantia", "DA");
-                DetalleAdelantoCesantia.Where(new TField("DA", "empresa"), OperadoresFiltros.igual, new TField("E", "empresa"));
-                DetalleAdelantoCesantia.Where(new TField("DA", "empleado"), OperadoresFiltros.igual, new TField("E", "empleado"));
+                DetalleAdelantoCesantia.Where(new TField("DA", "empresa"), OperadoresFiltros.Igual, new TField("E", "empresa"));
+                DetalleAdelantoCesantia.Where(new TField("DA", "empleado"), OperadoresFiltros.Igual, new TField("E", "empleado"));
 
                 TQuery tqResultado = new TQuery(this._Transaccion.Conexion);
                 tqResultado.Selected(new TField("E", "Empleado"));
@@ -132,11 +131,11 @@ namespace WELVAVEX.Planillas
                 tqResultado.From(new TFrom("Pl_Empleados", "E"));
                 tqResultado.From(DetalleAdelantoCesantia);
                 tqResultado.From(tjHeader);
-                tqResultado.Where(new TField("E", "empresa"), OperadoresFiltros.igual, new TValue(pEmpresa));
-                tqResultado.Where(new TField("E", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(pTipoPlanilla));
+                tqResultado.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                tqResultado.Where(new TField("E", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pTipoPlanilla));
                 // This filter on a left-joined column drops employees with no matching header, so
                 // only employees with an advance on that date come back.
-                tqResultado.Where(new TField("EA", "Fecha_Ejecucion"), OperadoresFiltros.igual, new TValue(pFecha_Ejecucion));
+                tqResultado.Where(new TField("EA", "Fecha_Ejecucion"), OperadoresFiltros.Igual, new TValue(pFecha_Ejecucion));
                 tqResultado.OrdenBy("", "NomCompleto");
 
                 if (tqResultado.Open())
@@ -180,8 +179,8 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin tjHeader = new TJoin(TTipoJoin.RightJoin, "Pl_Encabezado_AdelantoCesantia", "I");
-                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TField("I", "empresa"));
-                tjHeader.Where(new TField("A", "id"), OperadoresFiltros.igual, new TField("I", "id"));
+                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                tjHeader.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "id"));
 
                 TQuery tqResultado = new TQuery(this._Transaccion.Conexion);
                 // Both columns are summed over all headers of the employee and pay type that have
@@ -190,10 +189,10 @@ namespace WELVAVEX.Planillas
                 tqResultado.Selected(new TSum(new TField("A", "Total_Cesantia"), "Total_Cesantia"));
                 tqResultado.From(new TFrom("Pl_AdelantoCesantia", "A"));
                 tqResultado.From(tjHeader);
-                tqResultado.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                tqResultado.Where(new TField("A", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(tipoPlanilla));
-                tqResultado.Where(new TField("I", "Estado"), OperadoresFiltros.igual, new TValue("A"));
+                tqResultado.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                tqResultado.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(tipoPlanilla));
+                tqResultado.Where(new TField("I", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
 
                 if (tqResultado.Open())
                 {

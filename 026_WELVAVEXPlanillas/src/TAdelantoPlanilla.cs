@@ -1,6 +1,5 @@
 using WELVAVEX.Mensajes;
 using WELVAVEX.AccesoDatos;
-using WELVAVEX.AccesoDatos.ExpresionSQL;
 using WELVAVEX.AccesoTablas;
 using System;
 using System.Data;
@@ -43,9 +42,9 @@ namespace WELVAVEX.Planillas
                 // The advance table is left-joined on company, employee and pay type; the
                 // NumNomina filter on it still drops employees with no advance.
                 TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "pl_SalarioAdelanto", "A");
-                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TField("I", "empresa"));
-                tjHeader.Where(new TField("A", "empleado"), OperadoresFiltros.igual, new TField("I", "empleado"));
-                tjHeader.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.igual, new TField("I", "TipoPlanilla"));
+                tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                tjHeader.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
+                tjHeader.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("I", "TipoPlanilla"));
 
                 TQuery tqResultado = new TQuery(this._Transaccion.Conexion);
                 tqResultado.Selected(new TField("I", "Empleado"));
@@ -54,12 +53,12 @@ namespace WELVAVEX.Planillas
                 tqResultado.Selected(new TField("A", "Valor"));
                 tqResultado.From(new TFrom("Pl_Empleados", "I"));
                 tqResultado.From(tjHeader);
-                tqResultado.Where(new TField("I", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                tqResultado.Where(new TField("I", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(tipoPlanilla));
+                tqResultado.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                tqResultado.Where(new TField("I", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                tqResultado.Where(new TField("I", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(tipoPlanilla));
                 // Convert.ToInt32 throws on a non-numeric or empty NumNomina, which the catch
                 // reports as false.
-                tqResultado.Where(new TField("A", "NumNomina"), OperadoresFiltros.igual, new TValue(Convert.ToInt32(NumNomina)));
+                tqResultado.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(Convert.ToInt32(NumNomina)));
 
                 if (tqResultado.Open())
                 {

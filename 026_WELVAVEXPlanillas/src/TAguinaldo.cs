@@ -1,6 +1,5 @@
 using WELVAVEX.Mensajes;
 using WELVAVEX.AccesoDatos;
-using WELVAVEX.AccesoDatos.ExpresionSQL;
 using WELVAVEX.AccesoTablas;
 using System;
 using System.Data;
@@ -47,11 +46,11 @@ namespace WELVAVEX.Planillas
                 wQuery.SetValue("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
                 // The change time comes from the database server clock, not the client.
                 wQuery.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                wQuery.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                wQuery.Where(new TField("Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                wQuery.Where(new TField("TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                wQuery.Where(new TField("Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
-                wQuery.Where(new TField("Meses"), OperadoresFiltros.igual, new TValue(Cols.Meses));
+                wQuery.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                wQuery.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                wQuery.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                wQuery.Where(new TField("Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
+                wQuery.Where(new TField("Meses"), OperadoresFiltros.Igual, new TValue(Cols.Meses));
                 if (!wQuery.Execute())
                 {
                     Metodos.Save_Msg(this, wQuery.MSG_Error, "Modificar");
@@ -78,11 +77,11 @@ namespace WELVAVEX.Planillas
                 bool blnResult = true;
                 TDelete wQuery = new TDelete(this._Transaccion.Conexion);
                 wQuery.Table = "Pl_Aguinaldo";
-                wQuery.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                wQuery.Where(new TField("Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                wQuery.Where(new TField("TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                wQuery.Where(new TField("Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
-                wQuery.Where(new TField("Meses"), OperadoresFiltros.igual, new TValue(Cols.Meses));
+                wQuery.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                wQuery.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                wQuery.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                wQuery.Where(new TField("Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
+                wQuery.Where(new TField("Meses"), OperadoresFiltros.Igual, new TValue(Cols.Meses));
                 if (!wQuery.Execute())
                 {
                     Metodos.Save_Msg(this, wQuery.MSG_Error, "Eliminar");
@@ -119,11 +118,11 @@ namespace WELVAVEX.Planillas
                 wQuery.Selected(new TField("A", "Usuario_Modifica"));
                 wQuery.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
                 wQuery.From(new TFrom("Pl_Aguinaldo", "A"));
-                wQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                wQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                wQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                wQuery.Where(new TField("A", "Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
-                wQuery.Where(new TField("A", "Meses"), OperadoresFiltros.igual, new TValue(Cols.Meses));
+                wQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                wQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                wQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                wQuery.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
+                wQuery.Where(new TField("A", "Meses"), OperadoresFiltros.Igual, new TValue(Cols.Meses));
                 if (wQuery.Open())
                 {
                     if (wQuery.RowCount > 0)
@@ -289,23 +288,23 @@ namespace WELVAVEX.Planillas
                 wQuery.From(new TFrom("Pl_Aguinaldo", "A"));
                 if (pParam.Empresa > 0)
                 {
-                    wQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(pParam.Empresa));
+                    wQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    wQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.igual, new TValue(pParam.Empleado));
+                    wQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.TipoPlanilla > 0)
                 {
-                    wQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(pParam.TipoPlanilla));
+                    wQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
                 if (pParam.Anno > 0)
                 {
-                    wQuery.Where(new TField("A", "Ano"), OperadoresFiltros.igual, new TValue(pParam.Anno));
+                    wQuery.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(pParam.Anno));
                 }
                 if (pParam.Mes > 0)
                 {
-                    wQuery.Where(new TField("A", "Meses"), OperadoresFiltros.igual, new TValue(pParam.Mes));
+                    wQuery.Where(new TField("A", "Meses"), OperadoresFiltros.Igual, new TValue(pParam.Mes));
                 }
                 if (wQuery.Open())
                 {

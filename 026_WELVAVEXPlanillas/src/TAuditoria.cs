@@ -150,9 +150,9 @@ namespace WELVAVEX.Planillas
 				{
 					tQuery.Where(new TField("A", "Fecha"), OperadoresFiltros.Igual, new TValue(pParam.FechaDesde));
 				}
-				if (pParam.Usuario != null && pParam.Usuario != "")
+				if (pParam.Usuario != 0)
 				{
-					tQuery.Where(new TField("A", "Usuario"), OperadoresFiltros.Igual, new TValue(pParam.Usuario));
+					tQuery.Where(new TField("A", "Usuario"), OperadoresFiltros.Igual, new TValue(pParam.Usuario.ToString()));
 				}
 				if (tQuery.Open())
 				{

@@ -29,23 +29,23 @@ namespace WELVAVEX.Planillas
             {
                 // All four joins are LEFT, so a location row is listed even when a description
                 // table has no matching entry.
-                TJoin Area = new TJoin(TTipoJoin.LEFT, "pl_areas", "AR");
+                TJoin Area = new TJoin(TTipoJoin.Left, "pl_areas", "AR");
                 Area.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("AR", "Id"));
 
                 // Department, section and office ids are unique only within their parents, so each
                 // join repeats the parent keys. Areas are matched by Id alone.
-                TJoin Depto = new TJoin(TTipoJoin.LEFT, "pl_departamentos", "DE");
+                TJoin Depto = new TJoin(TTipoJoin.Left, "pl_departamentos", "DE");
                 Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("DE", "Empresa"));
                 Depto.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("DE", "Area"));
                 Depto.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("DE", "Id"));
 
-                TJoin Seccion = new TJoin(TTipoJoin.LEFT, "pl_secciones", "SE");
+                TJoin Seccion = new TJoin(TTipoJoin.Left, "pl_secciones", "SE");
                 Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("SE", "Empresa"));
                 Seccion.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("SE", "Area"));
                 Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("SE", "Depto"));
                 Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.oIgual, new TField("SE", "Id"));
 
-                TJoin Oficina = new TJoin(TTipoJoin.LEFT, "pl_oficinas", "O");
+                TJoin Oficina = new TJoin(TTipoJoin.Left, "pl_oficinas", "O");
                 Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("O", "Empresa"));
                 Oficina.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("O", "Area"));
                 Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("O", "Depto"));
@@ -56,10 +56,10 @@ namespace WELVAVEX.Planillas
                 // The location key joins the four numeric ids with "-". For example, Area 3, Depto
                 // 12, Seccion 4, Oficina 7 give "3-12-4-7". The name column below follows the same
                 // order.
-                query.Selected(new TConcat(new TConcat(new TConcat(new TCast(new TField("A", "Area"), TypeField.VARCHAR)
-                                    , new TCast(new TField("A", "Depto"), TypeField.VARCHAR)
-                                    , "-"), new TCast(new TField("A", "Seccion"), TypeField.VARCHAR), "-")
-                                    , new TCast(new TField("A", "Oficina"), TypeField.VARCHAR), "ubicacion_id", "-"));
+                query.Selected(new TConcat(new TConcat(new TConcat(new TCast(new TField("A", "Area"), TypeField.Varchar)
+                                    , new TCast(new TField("A", "Depto"), TypeField.Varchar)
+                                    , "-"), new TCast(new TField("A", "Seccion"), TypeField.Varchar), "-")
+                                    , new TCast(new TField("A", "Oficina"), TypeField.Varchar), "ubicacion_id", "-"));
                 query.Selected(new TField("A", "Empresa"));
                 query.Selected(new TField("A", "Empleado"));
                 query.Selected(new TConcat(new TConcat(new TConcat(new TField("AR", "Descripcion")
@@ -152,7 +152,7 @@ namespace WELVAVEX.Planillas
                 // time of day on pFechaHasta are included. For example, an end date of 2/10 keeps
                 // everything earlier than 3/10 00:00.
                 query.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.oMenor,
-                        new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.dDay));
+                        new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.dDay, ""));
                 // Rows in state "EL" are the ones Delete marks, so they never show in the
                 // employee's own list.
                 query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.oDife, new TValue("EL"));
@@ -175,7 +175,7 @@ namespace WELVAVEX.Planillas
                         query.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.oIgual, new TValue(pTipoSolicitud));
                         break;
                 }
-                query.OrdenBy(new TField("A", "Gestion_FechaSolicitud"), TipoOrden.DESC);
+                query.OrdenBy(new TField("A", "Gestion_FechaSolicitud"), TipoOrden.Desc);
                 if (query.Open())
                 {
                     if (query.RowCount > 0)
@@ -310,7 +310,7 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Empleado = new TJoin(TTipoJoin.LEFT, "PL_Empleados", "E");
+                TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
                 Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
                 Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
 
@@ -374,7 +374,7 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Empleado = new TJoin(TTipoJoin.LEFT, "PL_Empleados", "E");
+                TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
                 Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
                 Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
 
@@ -439,14 +439,14 @@ namespace WELVAVEX.Planillas
                 // LEFT joins keep requests whose employee, position or payroll type is missing. A
                 // null DiasVac, SalDia or TipoPlanilla then makes Field<decimal> or Field<int>
                 // throw, and the catch returns only the error item.
-                TJoin Empleado = new TJoin(TTipoJoin.LEFT, "PL_Empleados", "E");
+                TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
                 Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
                 Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
 
-                TJoin Puesto = new TJoin(TTipoJoin.LEFT, "PL_Puestos", "P");
+                TJoin Puesto = new TJoin(TTipoJoin.Left, "PL_Puestos", "P");
                 Puesto.Where(new TField("P", "id"), OperadoresFiltros.oIgual, new TField("E", "Puesto"));
 
-                TJoin Planilla = new TJoin(TTipoJoin.LEFT, "PL_TipoPlanilla", "TP");
+                TJoin Planilla = new TJoin(TTipoJoin.Left, "PL_TipoPlanilla", "TP");
                 Planilla.Where(new TField("E", "TipoPlanilla"), OperadoresFiltros.oIgual, new TField("TP", "TipoPlanilla"));
                 Planilla.Where(new TField("E", "Empresa"), OperadoresFiltros.oIgual, new TField("TP", "Empresa"));
 

@@ -36,22 +36,22 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Join_Areas = new TJoin(TTipoJoin.LEFTJOIN, "pl_areas", "AR");
+                TJoin Join_Areas = new TJoin(TTipoJoin.LeftJoin, "pl_areas", "AR");
                 Join_Areas.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("AR", "Id"));
 
-                TJoin Join_Depto = new TJoin(TTipoJoin.LEFTJOIN, "pl_departamentos", "DE");
+                TJoin Join_Depto = new TJoin(TTipoJoin.LeftJoin, "pl_departamentos", "DE");
                 Join_Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("DE", "Empresa"));
                 Join_Depto.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("DE", "Area"));
                 Join_Depto.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("DE", "Id"));
 
 
-                TJoin Join_Seccion = new TJoin(TTipoJoin.LEFTJOIN, "pl_secciones", "SE");
+                TJoin Join_Seccion = new TJoin(TTipoJoin.LeftJoin, "pl_secciones", "SE");
                 Join_Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("SE", "Empresa"));
                 Join_Seccion.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("SE", "Area"));
                 Join_Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("SE", "Depto"));
                 Join_Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.cIgual, new TField("SE", "Id"));
 
-                TJoin Join_Oficina = new TJoin(TTipoJoin.LEFTJOIN, "pl_oficinas", "O");
+                TJoin Join_Oficina = new TJoin(TTipoJoin.LeftJoin, "pl_oficinas", "O");
                 Join_Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("O", "Empresa"));
                 Join_Oficina.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("O", "Area"));
                 Join_Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("O", "Depto"));
@@ -425,7 +425,7 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Join_Empleados = new TJoin(TTipoJoin.LEFTJOIN, "PL_Empleados", "E");
+                TJoin Join_Empleados = new TJoin(TTipoJoin.LeftJoin, "PL_Empleados", "E");
                 Join_Empleados.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("E", "Empresa"));
                 Join_Empleados.Where(new TField("A", "Empleado"), OperadoresFiltros.cIgual, new TField("E", "Empleado"));
 

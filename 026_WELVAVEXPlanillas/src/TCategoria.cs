@@ -312,8 +312,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure _query = new TStoreProcedure(this._Transaccion.Conexion);
                 _query.ResultData = true;
                 _query.SpName = "PL_ConsecutivoWeb";
-                _query.Param(new TValue(999999), TTipoParamSP.IN);
-                _query.Param(new TValue("CATEGORIA"), TTipoParamSP.IN);
+                _query.Param(new TValue(999999), TTipoParamSP.In);
+                _query.Param(new TValue("CATEGORIA"), TTipoParamSP.In);
                 if (_query.Execute())
                 {
                     _query.Data.TableName = "Consecutivo";

@@ -44,28 +44,28 @@ namespace WELVAVEX.Planillas
             try
             {
                 bool Resultado = true;
-                Comunicaciones.TUpdate Modificar = new Comunicaciones.TUpdate(_Transaccion.Conexion);
+                AccesoDatos.TUpdate Modificar = new AccesoDatos.TUpdate(_Transaccion.Conexion);
 
                 Modificar.Table = "RM_Control_Entradas_Detalle";
 
-                Modificar.SetValue("HorasExtra", new Comunicaciones.TValue(Cols.HorasExtra));
-                Modificar.SetValue("HorasNoLab", new Comunicaciones.TValue(Cols.HorasNoLab));
-                Modificar.SetValue("HorasDobles", new Comunicaciones.TValue(Cols.HorasDobles));
-                Modificar.SetValue("Feriado", new Comunicaciones.TValue(Cols.Feriado));
-                Modificar.SetValue("HorasCalc", new Comunicaciones.TValue(Cols.HorasCalc));
-                Modificar.SetValue("HorasJornada", new Comunicaciones.TValue(Cols.HorasJornada));
-                Modificar.SetValue("Diferencia", new Comunicaciones.TValue(Cols.Diferencia));
-                Modificar.SetValue("DiferenciaMod", new Comunicaciones.TValue(Cols.DiferenciaMod));
-                Modificar.SetValue("Estado", new Comunicaciones.TValue(Cols.Estado));
+                Modificar.SetValue("HorasExtra", new AccesoDatos.TValue(Cols.HorasExtra));
+                Modificar.SetValue("HorasNoLab", new AccesoDatos.TValue(Cols.HorasNoLab));
+                Modificar.SetValue("HorasDobles", new AccesoDatos.TValue(Cols.HorasDobles));
+                Modificar.SetValue("Feriado", new AccesoDatos.TValue(Cols.Feriado));
+                Modificar.SetValue("HorasCalc", new AccesoDatos.TValue(Cols.HorasCalc));
+                Modificar.SetValue("HorasJornada", new AccesoDatos.TValue(Cols.HorasJornada));
+                Modificar.SetValue("Diferencia", new AccesoDatos.TValue(Cols.Diferencia));
+                Modificar.SetValue("DiferenciaMod", new AccesoDatos.TValue(Cols.DiferenciaMod));
+                Modificar.SetValue("Estado", new AccesoDatos.TValue(Cols.Estado));
 
                 // The row is located by the full key of ID, Empresa, Sucursal, Empleado and Fecha.
                 // Key columns are therefore never updated; changing one of them requires Eliminar
                 // followed by Guardar.
-                Modificar.Where(new Comunicaciones.TField("ID"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.ID));
-                Modificar.Where(new Comunicaciones.TField("Empresa"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empresa));
-                Modificar.Where(new Comunicaciones.TField("Sucursal"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Sucursal));
-                Modificar.Where(new Comunicaciones.TField("Empleado"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empleado));
-                Modificar.Where(new Comunicaciones.TField("Fecha"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Fecha));
+                Modificar.Where(new AccesoDatos.TField("ID"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.ID));
+                Modificar.Where(new AccesoDatos.TField("Empresa"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empresa));
+                Modificar.Where(new AccesoDatos.TField("Sucursal"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Sucursal));
+                Modificar.Where(new AccesoDatos.TField("Empleado"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empleado));
+                Modificar.Where(new AccesoDatos.TField("Fecha"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Fecha));
 
                 // Execute reporting false is recorded both in the message log and in MsgError. The
                 // same failure path is used by Eliminar and Guardar.
@@ -95,16 +95,16 @@ namespace WELVAVEX.Planillas
             try
             {
                 bool Resultado = true;
-                Comunicaciones.TDelete Eliminar = new Comunicaciones.TDelete(_Transaccion.Conexion);
+                AccesoDatos.TDelete Eliminar = new AccesoDatos.TDelete(_Transaccion.Conexion);
                 Eliminar.Table = "RM_Control_Entradas_Detalle";
 
                 // Same five-column key as Modificar and ListKey, so a delete removes at most the
                 // rows matching that exact combination.
-                Eliminar.Where(new Comunicaciones.TField("ID"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.ID));
-                Eliminar.Where(new Comunicaciones.TField("Empresa"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empresa));
-                Eliminar.Where(new Comunicaciones.TField("Sucursal"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Sucursal));
-                Eliminar.Where(new Comunicaciones.TField("Empleado"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empleado));
-                Eliminar.Where(new Comunicaciones.TField("Fecha"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Fecha));
+                Eliminar.Where(new AccesoDatos.TField("ID"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.ID));
+                Eliminar.Where(new AccesoDatos.TField("Empresa"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empresa));
+                Eliminar.Where(new AccesoDatos.TField("Sucursal"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Sucursal));
+                Eliminar.Where(new AccesoDatos.TField("Empleado"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empleado));
+                Eliminar.Where(new AccesoDatos.TField("Fecha"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Fecha));
 
                 if (!Eliminar.Execute())
                 {
@@ -131,29 +131,29 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                Comunicaciones.TQuery Consulta = new Comunicaciones.TQuery(_Transaccion.Conexion);
-                Consulta.Selected(new Comunicaciones.TField("A", "ID"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Empresa"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Sucursal"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Empleado"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Fecha"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasExtra"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasNoLab"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasDobles"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Feriado"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasCalc"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasJornada"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Diferencia"));
-                Consulta.Selected(new Comunicaciones.TField("A", "DiferenciaMod"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Estado"));
+                AccesoDatos.TQuery Consulta = new AccesoDatos.TQuery(_Transaccion.Conexion);
+                Consulta.Selected(new AccesoDatos.TField("A", "ID"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Empresa"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Sucursal"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Empleado"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Fecha"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasExtra"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasNoLab"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasDobles"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Feriado"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasCalc"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasJornada"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Diferencia"));
+                Consulta.Selected(new AccesoDatos.TField("A", "DiferenciaMod"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Estado"));
 
-                Consulta.From(new Comunicaciones.TFrom("RM_Control_Entradas_Detalle", "A", true));
+                Consulta.From(new AccesoDatos.TFrom("RM_Control_Entradas_Detalle", "A", true));
 
-                Consulta.Where(new Comunicaciones.TField("A", "ID"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.ID));
-                Consulta.Where(new Comunicaciones.TField("A", "Empresa"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empresa));
-                Consulta.Where(new Comunicaciones.TField("A", "Sucursal"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Sucursal));
-                Consulta.Where(new Comunicaciones.TField("A", "Empleado"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Empleado));
-                Consulta.Where(new Comunicaciones.TField("A", "Fecha"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(Cols.Fecha));
+                Consulta.Where(new AccesoDatos.TField("A", "ID"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.ID));
+                Consulta.Where(new AccesoDatos.TField("A", "Empresa"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empresa));
+                Consulta.Where(new AccesoDatos.TField("A", "Sucursal"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Sucursal));
+                Consulta.Where(new AccesoDatos.TField("A", "Empleado"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Empleado));
+                Consulta.Where(new AccesoDatos.TField("A", "Fecha"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(Cols.Fecha));
 
                 // Open failing and Open returning no rows are separate cases: the first means the
                 // query itself failed, the second means no record matched the key.
@@ -202,24 +202,24 @@ namespace WELVAVEX.Planillas
             try
             {
                 bool Resultado = true;
-                Comunicaciones.TInsert Agregar = new Comunicaciones.TInsert(_Transaccion.Conexion);
+                AccesoDatos.TInsert Agregar = new AccesoDatos.TInsert(_Transaccion.Conexion);
                 Agregar.Table = "RM_Control_Entradas_Detalle";
                 // Cols.ID must already be set, for example from Next_Identity, because the insert
                 // writes it explicitly with the other key columns.
-                Agregar.Into("ID", new Comunicaciones.TValue(Cols.ID));
-                Agregar.Into("Empresa", new Comunicaciones.TValue(Cols.Empresa));
-                Agregar.Into("Sucursal", new Comunicaciones.TValue(Cols.Sucursal));
-                Agregar.Into("Empleado", new Comunicaciones.TValue(Cols.Empleado));
-                Agregar.Into("Fecha", new Comunicaciones.TValue(Cols.Fecha));
-                Agregar.Into("HorasExtra", new Comunicaciones.TValue(Cols.HorasExtra));
-                Agregar.Into("HorasNoLab", new Comunicaciones.TValue(Cols.HorasNoLab));
-                Agregar.Into("HorasDobles", new Comunicaciones.TValue(Cols.HorasDobles));
-                Agregar.Into("Feriado", new Comunicaciones.TValue(Cols.Feriado));
-                Agregar.Into("HorasCalc", new Comunicaciones.TValue(Cols.HorasCalc));
-                Agregar.Into("HorasJornada", new Comunicaciones.TValue(Cols.HorasJornada));
-                Agregar.Into("Diferencia", new Comunicaciones.TValue(Cols.Diferencia));
-                Agregar.Into("DiferenciaMod", new Comunicaciones.TValue(Cols.DiferenciaMod));
-                Agregar.Into("Estado", new Comunicaciones.TValue(Cols.Estado));
+                Agregar.Into("ID", new AccesoDatos.TValue(Cols.ID));
+                Agregar.Into("Empresa", new AccesoDatos.TValue(Cols.Empresa));
+                Agregar.Into("Sucursal", new AccesoDatos.TValue(Cols.Sucursal));
+                Agregar.Into("Empleado", new AccesoDatos.TValue(Cols.Empleado));
+                Agregar.Into("Fecha", new AccesoDatos.TValue(Cols.Fecha));
+                Agregar.Into("HorasExtra", new AccesoDatos.TValue(Cols.HorasExtra));
+                Agregar.Into("HorasNoLab", new AccesoDatos.TValue(Cols.HorasNoLab));
+                Agregar.Into("HorasDobles", new AccesoDatos.TValue(Cols.HorasDobles));
+                Agregar.Into("Feriado", new AccesoDatos.TValue(Cols.Feriado));
+                Agregar.Into("HorasCalc", new AccesoDatos.TValue(Cols.HorasCalc));
+                Agregar.Into("HorasJornada", new AccesoDatos.TValue(Cols.HorasJornada));
+                Agregar.Into("Diferencia", new AccesoDatos.TValue(Cols.Diferencia));
+                Agregar.Into("DiferenciaMod", new AccesoDatos.TValue(Cols.DiferenciaMod));
+                Agregar.Into("Estado", new AccesoDatos.TValue(Cols.Estado));
 
                 if (!Agregar.Execute())
                 {
@@ -247,32 +247,32 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                Comunicaciones.TQuery Consulta = new Comunicaciones.TQuery(_Transaccion.Conexion);
+                AccesoDatos.TQuery Consulta = new AccesoDatos.TQuery(_Transaccion.Conexion);
 
-                Consulta.Selected(new Comunicaciones.TField("A", "ID"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Empresa"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Sucursal"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Empleado"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Fecha"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasExtra"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasNoLab"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasDobles"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Feriado"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasCalc"));
-                Consulta.Selected(new Comunicaciones.TField("A", "HorasJornada"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Diferencia"));
-                Consulta.Selected(new Comunicaciones.TField("A", "DiferenciaMod"));
-                Consulta.Selected(new Comunicaciones.TField("A", "Estado"));
+                Consulta.Selected(new AccesoDatos.TField("A", "ID"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Empresa"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Sucursal"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Empleado"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Fecha"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasExtra"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasNoLab"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasDobles"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Feriado"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasCalc"));
+                Consulta.Selected(new AccesoDatos.TField("A", "HorasJornada"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Diferencia"));
+                Consulta.Selected(new AccesoDatos.TField("A", "DiferenciaMod"));
+                Consulta.Selected(new AccesoDatos.TField("A", "Estado"));
 
-                Consulta.From(new Comunicaciones.TFrom("RM_Control_Entradas_Detalle", "A", true));
+                Consulta.From(new AccesoDatos.TFrom("RM_Control_Entradas_Detalle", "A", true));
 
                 // A filter is added only when its value is above zero, so zero or a negative value
                 // means "any". With all four at zero, every row in the table is returned. Fecha is
                 // never filtered here.
-                if (pParam.Id > 0) Consulta.Where(new Comunicaciones.TField("A", "ID"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(pParam.Id));
-                if (pParam.Empresa > 0) Consulta.Where(new Comunicaciones.TField("A", "Empresa"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(pParam.Empresa));
-                if (pParam.Sucursal > 0) Consulta.Where(new Comunicaciones.TField("A", "Sucursal"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(pParam.Sucursal));
-                if (pParam.Empleado > 0) Consulta.Where(new Comunicaciones.TField("A", "Empleado"), Comunicaciones.OperadoresFiltros.igual, new Comunicaciones.TValue(pParam.Empleado));
+                if (pParam.Id > 0) Consulta.Where(new AccesoDatos.TField("A", "ID"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(pParam.Id));
+                if (pParam.Empresa > 0) Consulta.Where(new AccesoDatos.TField("A", "Empresa"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(pParam.Empresa));
+                if (pParam.Sucursal > 0) Consulta.Where(new AccesoDatos.TField("A", "Sucursal"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(pParam.Sucursal));
+                if (pParam.Empleado > 0) Consulta.Where(new AccesoDatos.TField("A", "Empleado"), AccesoDatos.OperadoresFiltros.Igual, new AccesoDatos.TValue(pParam.Empleado));
 
                 if (Consulta.Open())
                 {
@@ -381,7 +381,7 @@ namespace WELVAVEX.Planillas
                 // Returns -1 on any failure, so callers must check for it before using the value
                 // as an ID.
                 int Resultado = -1;
-                Comunicaciones.TStoreProcedure Consulta = new Comunicaciones.TStoreProcedure(_Transaccion.Conexion);
+                AccesoDatos.TStoreProcedure Consulta = new AccesoDatos.TStoreProcedure(_Transaccion.Conexion);
                 Consulta.ResultData = true;
                 Consulta.SpName = "PL_Consecutivo";
 

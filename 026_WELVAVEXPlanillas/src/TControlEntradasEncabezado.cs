@@ -554,7 +554,7 @@ namespace WELVAVEX.Planillas
                     // The Select lambda assigns the branch name as a side effect; FirstOrDefault
                     // forces evaluation of only the first match, so the first entry with that
                     // Suc_Id wins. With no match, the name stays "Indefinido".
-                    ListaSuc.Where(x => x.Suc_Id == pSucursal).Select(x => _Nombre = x.Suc_Nombre).FirstOrDefault();
+                    ListaSuc.Where(x => x.Suc_Id == pSucursal).Select(x => _Nombre = x.Nombre).FirstOrDefault();
                 }
             }
 

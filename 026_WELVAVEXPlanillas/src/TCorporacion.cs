@@ -41,36 +41,36 @@ namespace WELVAVEX.Planillas
             // stored id.
             if (pCorporacion.Corporacion_Id > 0)
             {
-                 Consulta.Where(new TField("A", "Corporacion_Id"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Id));
+                 Consulta.Where(new TField("A", "Corporacion_Id"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Id));
             }
 
             if (pCorporacion.Corporacion_Nombre != null && pCorporacion.Corporacion_Nombre != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Nombre"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Nombre));
+                 Consulta.Where(new TField("A", "Corporacion_Nombre"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Nombre));
             }
             if (pCorporacion.Corporacion_Direccion != null && pCorporacion.Corporacion_Direccion != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Direccion"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Direccion));
+                 Consulta.Where(new TField("A", "Corporacion_Direccion"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Direccion));
             }
             if (pCorporacion.Corporacion_Email != null && pCorporacion.Corporacion_Email != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Email"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Email));
+                 Consulta.Where(new TField("A", "Corporacion_Email"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Email));
             }
             if (pCorporacion.Corporacion_Fax != null && pCorporacion.Corporacion_Fax != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Fax"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Fax));
+                 Consulta.Where(new TField("A", "Corporacion_Fax"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Fax));
             }
             if (pCorporacion.Corporacion_Telefono != null && pCorporacion.Corporacion_Telefono != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Telefono"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Telefono));
+                 Consulta.Where(new TField("A", "Corporacion_Telefono"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Telefono));
             }
             if (pCorporacion.Corporacion_Site != null && pCorporacion.Corporacion_Site != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_Site"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Site));
+                 Consulta.Where(new TField("A", "Corporacion_Site"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Site));
             }
             if (pCorporacion.Corporacion_CedulaJuridica != null && pCorporacion.Corporacion_CedulaJuridica != "")
             {
-                 Consulta.Where(new TField("A", "Corporacion_CedulaJuridica"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_CedulaJuridica));
+                 Consulta.Where(new TField("A", "Corporacion_CedulaJuridica"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_CedulaJuridica));
             }
 
             if (Consulta.Open())
@@ -157,7 +157,7 @@ namespace WELVAVEX.Planillas
             Modificar.SetValue("Corporacion_Fecha_Actualizacion", new TGetDate());
             Modificar.SetValue("Corporacion_CedulaJuridica", new TValue(pCorporacion.Corporacion_CedulaJuridica));
 
-            Modificar.Where(new TField("Corporacion_Id"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Id));
+            Modificar.Where(new TField("Corporacion_Id"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Id));
             if (!Modificar.Execute())
             {
                Metodos.Save_Msg(this, Modificar.MSG_Error, "Modificar");
@@ -175,7 +175,7 @@ namespace WELVAVEX.Planillas
             Boolean resultado = true;
             TDelete borrar = new TDelete(_Transaccion.Conexion);
             borrar.Table = "Corporacion";
-            borrar.Where(new TField("Corporacion_Id"), OperadoresFiltros.igual, new TValue(pCorporacion.Corporacion_Id));
+            borrar.Where(new TField("Corporacion_Id"), OperadoresFiltros.Igual, new TValue(pCorporacion.Corporacion_Id));
             if (!borrar.Execute())
             {
                 Metodos.Save_Msg(this, borrar.MSG_Error, "Eliminar");

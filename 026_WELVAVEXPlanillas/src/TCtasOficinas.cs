@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using WELVAVEX.AccesoTablas;
 using System.Data;
-using LD.Mensajes;
+using WELVAVEX.Mensajes;
 
 namespace WELVAVEX.Planillas
 {
@@ -48,13 +48,13 @@ namespace WELVAVEX.Planillas
 
                 // All seven key parts are required. Leaving out Ingreso or Tipo would update every
                 // item mapping of the office.
-                Query.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query.Where(new TField("Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query.Where(new TField("Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query.Where(new TField("Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query.Where(new TField("Oficina"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
-                Query.Where(new TField("Ingreso"), OperadoresFiltros.igual, new TValue(Cols.Ingreso));
-                Query.Where(new TField("Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
+                Query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("Ingreso"), OperadoresFiltros.Igual, new TValue(Cols.Ingreso));
+                Query.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
                 if (!Query.Execute())
                 {
@@ -85,13 +85,13 @@ namespace WELVAVEX.Planillas
 
                 Query.Table = "Pl_CtasOficinas";
 
-                Query.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query.Where(new TField("Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query.Where(new TField("Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query.Where(new TField("Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query.Where(new TField("Oficina"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
-                Query.Where(new TField("Ingreso"), OperadoresFiltros.igual, new TValue(Cols.Ingreso));
-                Query.Where(new TField("Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
+                Query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("Ingreso"), OperadoresFiltros.Igual, new TValue(Cols.Ingreso));
+                Query.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
                 if (!Query.Execute())
                 {
@@ -146,13 +146,13 @@ namespace WELVAVEX.Planillas
 
                 Query.From(new TFrom("Pl_CtasOficinas", "A"));
 
-                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query.Where(new TField("A", "Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query.Where(new TField("A", "Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
-                Query.Where(new TField("A", "Ingreso"), OperadoresFiltros.igual, new TValue(Cols.Ingreso));
-                Query.Where(new TField("A", "Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
+                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("A", "Ingreso"), OperadoresFiltros.Igual, new TValue(Cols.Ingreso));
+                Query.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
                 if (Query.Open())
                 {
@@ -273,31 +273,31 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    Query.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(pParam.Empresa));
+                    Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Area > 0)
                 {
-                    Query.Where(new TField("A", "Area"), OperadoresFiltros.igual, new TValue(pParam.Area));
+                    Query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
                 if (pParam.Depto > 0)
                 {
-                    Query.Where(new TField("A", "Depto"), OperadoresFiltros.igual, new TValue(pParam.Depto));
+                    Query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
                 if (pParam.Seccion > 0)
                 {
-                    Query.Where(new TField("A", "Seccion"), OperadoresFiltros.igual, new TValue(pParam.Seccion));
+                    Query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
                 if (pParam.Oficina > 0)
                 {
-                    Query.Where(new TField("A", "Oficina"), OperadoresFiltros.igual, new TValue(pParam.Oficina));
+                    Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
                 if (pParam.Ingreso > 0)
                 {
-                    Query.Where(new TField("A", "Ingreso"), OperadoresFiltros.igual, new TValue(pParam.Ingreso));
+                    Query.Where(new TField("A", "Ingreso"), OperadoresFiltros.Igual, new TValue(pParam.Ingreso));
                 }
                 if (pParam.Tipo != null && pParam.Tipo != "")
                 {
-                    Query.Where(new TField("A", "Tipo"), OperadoresFiltros.igual, new TValue(pParam.Tipo));
+                    Query.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.Tipo));
                 }
 
                 if (Query.Open())
@@ -351,48 +351,48 @@ namespace WELVAVEX.Planillas
                 // PL_Oficinas is right-joined on company only. The office is then narrowed by the
                 // Area, Depto, Seccion and id filters in the WHERE clause.
                 TJoin Join2 = new TJoin(TTipoJoin.RightJoin, "PL_Oficinas", "C");
-                Join2.Where(new TField("C", "Empresa"), OperadoresFiltros.igual, new TField("I", "Empresa"));
+                Join2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
 
                 // A mapping row must match the office on all five key parts, and the item on Tipo
                 // and Id (stored as Ingreso).
                 TJoin Join3 = new TJoin(TTipoJoin.InnerJoin, "Pl_CtasOficinas", "B");
-                Join3.Where(new TField("B", "Empresa"), OperadoresFiltros.igual, new TField("C", "Empresa"));
-                Join3.Where(new TField("B", "Area"), OperadoresFiltros.igual, new TField("C", "Area"));
-                Join3.Where(new TField("B", "Depto"), OperadoresFiltros.igual, new TField("C", "Depto"));
-                Join3.Where(new TField("B", "Seccion"), OperadoresFiltros.igual, new TField("C", "Seccion"));
-                Join3.Where(new TField("B", "Oficina"), OperadoresFiltros.igual, new TField("C", "Id"));
-                Join3.Where(new TField("B", "Tipo"), OperadoresFiltros.igual, new TField("I", "Tipo"));
-                Join3.Where(new TField("B", "Ingreso"), OperadoresFiltros.igual, new TField("I", "Id"));
+                Join3.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                Join3.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
+                Join3.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
+                Join3.Where(new TField("B", "Seccion"), OperadoresFiltros.Igual, new TField("C", "Seccion"));
+                Join3.Where(new TField("B", "Oficina"), OperadoresFiltros.Igual, new TField("C", "Id"));
+                Join3.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
+                Join3.Where(new TField("B", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
 
                 TJoin Join4 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
-                Join4.Where(new TField("D", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join4.Where(new TField("D", "ID"), OperadoresFiltros.igual, new TField("B", "Centro_Costo"));
+                Join4.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join4.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo"));
 
                 TJoin Join5 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
-                Join5.Where(new TField("E", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join5.Where(new TField("E", "ID"), OperadoresFiltros.igual, new TField("B", "CtaContable"));
+                Join5.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join5.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
                 // F is the item's own account from the catalogue. It is used below as the fallback
                 // when the office mapping gives no account.
                 TJoin Join6 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "F");
-                Join6.Where(new TField("F", "Empresa"), OperadoresFiltros.igual, new TField("I", "Empresa"));
-                Join6.Where(new TField("F", "ID"), OperadoresFiltros.igual, new TField("I", "CtaContable"));
+                Join6.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                Join6.Where(new TField("F", "ID"), OperadoresFiltros.Igual, new TField("I", "CtaContable"));
 
                 TJoin Join7 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "G");
-                Join7.Where(new TField("G", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join7.Where(new TField("G", "ID"), OperadoresFiltros.igual, new TField("B", "Centro_Costo2"));
+                Join7.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join7.Where(new TField("G", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo2"));
 
                 TJoin Join8 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "H");
-                Join8.Where(new TField("H", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join8.Where(new TField("H", "ID"), OperadoresFiltros.igual, new TField("B", "Centro_Costo3"));
+                Join8.Where(new TField("H", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join8.Where(new TField("H", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo3"));
 
                 TJoin Join9 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "J");
-                Join9.Where(new TField("J", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join9.Where(new TField("J", "ID"), OperadoresFiltros.igual, new TField("B", "Centro_Costo4"));
+                Join9.Where(new TField("J", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join9.Where(new TField("J", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo4"));
 
                 TJoin Join10 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "K");
-                Join10.Where(new TField("K", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join10.Where(new TField("K", "ID"), OperadoresFiltros.igual, new TField("B", "Centro_Costo5"));
+                Join10.Where(new TField("K", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join10.Where(new TField("K", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo5"));
 
                 Query.Selected(new TField("C", "Empresa"));
                 Query.Selected(new TField("C", "Area"));
@@ -443,16 +443,16 @@ namespace WELVAVEX.Planillas
                 Query.From(Join9);
                 Query.From(Join10);
 
-                Query.Where(new TField("I", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query.Where(new TField("I", "Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
-                Query.Where(new TField("C", "Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query.Where(new TField("C", "Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query.Where(new TField("C", "id"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("I", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("I", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
+                Query.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("C", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("C", "id"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
                 // Sorts by item. Within an item, CtaContable and Centro_Costo are descending, so
                 // stored ids come before the -1 placeholders.
-                Query.OrdenBy(new TField("", "Ingreso"), TipoOrden.Asc);
+                Query.OrdenBy(new TField("", "Ingreso"), TipoOrden.ASC);
                 Query.OrdenBy(new TField("", "CtaContable"), TipoOrden.Desc);
                 Query.OrdenBy(new TField("", "Centro_Costo"), TipoOrden.Desc);
 
@@ -509,17 +509,17 @@ namespace WELVAVEX.Planillas
                 TQuery Query2 = new TQuery(_Transaccion.Conexion);
 
                 TJoin Join1 = new TJoin(TTipoJoin.RightJoin, "Pl_CtasOficinas", "C");
-                Join1.Where(new TField("C", "Empresa"), OperadoresFiltros.igual, new TField("I", "Empresa"));
-                Join1.Where(new TField("C", "Ingreso"), OperadoresFiltros.igual, new TField("I", "Id"));
-                Join1.Where(new TField("C", "Tipo"), OperadoresFiltros.igual, new TField("I", "Tipo"));
+                Join1.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                Join1.Where(new TField("C", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
+                Join1.Where(new TField("C", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
 
                 TJoin Join2 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
-                Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.igual, new TField("C", "Empresa"));
-                Join2.Where(new TField("D", "ID"), OperadoresFiltros.igual, new TField("C", "Centro_Costo"));
+                Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                Join2.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
                 TJoin Join3 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
-                Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.igual, new TField("C", "Empresa"));
-                Join3.Where(new TField("E", "ID"), OperadoresFiltros.igual, new TField("C", "CtaContable"));
+                Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                Join3.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("C", "CtaContable"));
 
 
                 Query.Selected(new TValue(1, "Ordene"));
@@ -545,32 +545,32 @@ namespace WELVAVEX.Planillas
                 Query.From(Join2);
                 Query.From(Join3);
 
-                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query.Where(new TField("A", "Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query.Where(new TField("A", "Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
-                Query.Where(new TField("A", "Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
+                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
                 TJoin Join4 = new TJoin(TTipoJoin.RightJoin, "PL_Oficinas", "C");
-                Join4.Where(new TField("C", "Empresa"), OperadoresFiltros.igual, new TField("I", "Empresa"));
+                Join4.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
 
                 TJoin Join5 = new TJoin(TTipoJoin.InnerJoin, "Pl_CtasOficinas", "B");
-                Join5.Where(new TField("B", "Empresa"), OperadoresFiltros.igual, new TField("C", "Empresa"));
-                Join5.Where(new TField("B", "Area"), OperadoresFiltros.igual, new TField("C", "Area"));
-                Join5.Where(new TField("B", "Depto"), OperadoresFiltros.igual, new TField("C", "Depto"));
-                Join5.Where(new TField("B", "Seccion"), OperadoresFiltros.igual, new TField("C", "Seccion"));
-                Join5.Where(new TField("B", "Oficina"), OperadoresFiltros.igual, new TField("C", "Id"));
-                Join5.Where(new TField("B", "Tipo"), OperadoresFiltros.igual, new TField("I", "Tipo"));
-                Join5.Where(new TField("B", "Ingreso"), OperadoresFiltros.igual, new TField("I", "Id"));
+                Join5.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                Join5.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
+                Join5.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
+                Join5.Where(new TField("B", "Seccion"), OperadoresFiltros.Igual, new TField("C", "Seccion"));
+                Join5.Where(new TField("B", "Oficina"), OperadoresFiltros.Igual, new TField("C", "Id"));
+                Join5.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
+                Join5.Where(new TField("B", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
 
                 TJoin Join6 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
-                Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.igual, new TField("C", "Empresa"));
-                Join2.Where(new TField("D", "ID"), OperadoresFiltros.igual, new TField("C", "Centro_Costo"));
+                Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                Join2.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
                 TJoin Join7 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
-                Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.igual, new TField("B", "Empresa"));
-                Join3.Where(new TField("E", "ID"), OperadoresFiltros.igual, new TField("B", "CtaContable"));
+                Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                Join3.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
 
                 Query2.Selected(new TValue(2, "Ordene"));
@@ -597,15 +597,15 @@ namespace WELVAVEX.Planillas
                 Query.From(Join6);
                 Query.From(Join7);
 
-                Query2.Where(new TField("I", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                Query2.Where(new TField("C", "Area"), OperadoresFiltros.igual, new TValue(Cols.Area));
-                Query2.Where(new TField("C", "Depto"), OperadoresFiltros.igual, new TValue(Cols.Depto));
-                Query2.Where(new TField("C", "Seccion"), OperadoresFiltros.igual, new TValue(Cols.Seccion));
-                Query2.Where(new TField("C", "Oficina"), OperadoresFiltros.igual, new TValue(Cols.Oficina));
-                Query2.Where(new TField("I", "Tipo"), OperadoresFiltros.igual, new TValue(Cols.Tipo));
+                Query2.Where(new TField("I", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query2.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query2.Where(new TField("C", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query2.Where(new TField("C", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query2.Where(new TField("C", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query2.Where(new TField("I", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
-                Query2.OrdenBy(new TField("Ordene"), TipoOrden.Asc);
-                Query2.OrdenBy(new TField("", "Ingreso"), TipoOrden.Asc);
+                Query2.OrdenBy(new TField("Ordene"), TipoOrden.ASC);
+                Query2.OrdenBy(new TField("", "Ingreso"), TipoOrden.ASC);
 
 
                 // Both selects go into the UNION in this order, and it is opened as a single

@@ -216,13 +216,13 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure procedure = new TStoreProcedure(_Transaccion.Conexion);
                 procedure.ResultData = false;
                 procedure.SpName = "PL_AplicarDedNoAplicada";
-                procedure.Param(new TValue(Cols.Empresa), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.Empleado), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.IngresoDeduccion), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.Tipo), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.TipoPlanilla), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.NumNomina), TTipoParamSP.INPUT);
-                procedure.Param(new TValue(Cols.Abono), TTipoParamSP.INPUT);
+                procedure.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.Empleado), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.IngresoDeduccion), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.Tipo), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.TipoPlanilla), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.NumNomina), TTipoParamSP.Input);
+                procedure.Param(new TValue(Cols.Abono), TTipoParamSP.Input);
                 if (procedure.Execute())
                 {
                     this.MsgError = "";
@@ -436,18 +436,18 @@ namespace WELVAVEX.Planillas
         TRegDeducNoAplicadas Record_Col(DataRow pItem)
         {
             Cols = new TRegDeducNoAplicadas();
-            Cols.Empresa = Field<int>(pItem, "Empresa");
-            Cols.Empleado = Field<int>(pItem, "Empleado");
-            Cols.IngresoDeduccion = Field<int>(pItem, "IngresoDeduccion");
-            Cols.Tipo = Field<string>(pItem, "Tipo");
-            Cols.TipoPlanilla = Field<int>(pItem, "TipoPlanilla");
-            Cols.NumNomina = Field<int>(pItem, "NumNomina");
-            Cols.Monto = Field<decimal>(pItem, "Monto");
-            Cols.Saldo = Field<decimal>(pItem, "Saldo");
-            Cols.prioridad = Field<int>(pItem, "prioridad");
-            Cols.NomIngDed = Field<string>(pItem, "NomIngDed");
-            Cols.NomCompleto = Field<string>(pItem, "NomCompleto");
-            Cols.Abono = Field<decimal>(pItem, "Abono");
+            Cols.Empresa = DataRowExtensions.Field<int>(pItem, "Empresa");
+            Cols.Empleado = DataRowExtensions.Field<int>(pItem, "Empleado");
+            Cols.IngresoDeduccion = DataRowExtensions.Field<int>(pItem, "IngresoDeduccion");
+            Cols.Tipo = DataRowExtensions.Field<string>(pItem, "Tipo");
+            Cols.TipoPlanilla = DataRowExtensions.Field<int>(pItem, "TipoPlanilla");
+            Cols.NumNomina = DataRowExtensions.Field<int>(pItem, "NumNomina");
+            Cols.Monto = DataRowExtensions.Field<decimal>(pItem, "Monto");
+            Cols.Saldo = DataRowExtensions.Field<decimal>(pItem, "Saldo");
+            Cols.prioridad = DataRowExtensions.Field<int>(pItem, "prioridad");
+            Cols.NomIngDed = DataRowExtensions.Field<string>(pItem, "NomIngDed");
+            Cols.NomCompleto = DataRowExtensions.Field<string>(pItem, "NomCompleto");
+            Cols.Abono = DataRowExtensions.Field<decimal>(pItem, "Abono");
             return Cols;
         }
         
@@ -469,7 +469,7 @@ namespace WELVAVEX.Planillas
                     procedure.Data.TableName = "Consecutivo";
                     _Data.Tables.Add(procedure.Data);
                     // Throws if the procedure returns no rows. The catch turns that into -1.
-                    Result = Field<int>(procedure.Data.Rows[0],0);
+                    Result = DataRowExtensions.Field<int>(procedure.Data.Rows[0],0);
                 }
                 else
                 {

@@ -47,9 +47,9 @@ namespace WELVAVEX.Planillas
                 // matching RH_AccionPersonal row. In that case the caller sees "No hay datos que
                 // mostrar".
                 TJoin j1 = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                j1.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("A", "empresa"));
-                j1.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("A", "empleado"));
-                j1.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("A", "Numero"));
+                j1.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("A", "empresa"));
+                j1.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("A", "empleado"));
+                j1.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("A", "Numero"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("A","Empleado"));
@@ -66,9 +66,9 @@ namespace WELVAVEX.Planillas
                 q.From(new TFrom("RH_Aumentos", "A", true));
                 q.From(j1);
 
-                q.Where(new TField("A", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("A", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 // Open() returning false means the query itself failed. An empty result is handled
                 // separately by the RowCount check.
@@ -133,17 +133,17 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin jCP = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                jCP.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("CP", "empresa"));
-                jCP.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("CP", "empleado"));
-                jCP.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("CP", "Numero"));
+                jCP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("CP", "empresa"));
+                jCP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("CP", "empleado"));
+                jCP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("CP", "Numero"));
 
                 // Alias PA is joined on PuestoAnterior and alias PN on PuestoActual. The column
                 // aliases chosen in the select below decide which text lands in each field.
                 TJoin jPA = new TJoin(TTipoJoin.Inner_Join, "pl_puestos", "PA");
-                jPA.Where(new TField("PA", "id"), OperadoresFiltros.igual, new TField("CP", "PuestoAnterior"));
+                jPA.Where(new TField("PA", "id"), OperadoresFiltros.Igual, new TField("CP", "PuestoAnterior"));
 
                 TJoin jPN = new TJoin(TTipoJoin.Inner_Join, "pl_puestos", "PN");
-                jPN.Where(new TField("PN", "id"), OperadoresFiltros.igual, new TField("CP", "PuestoActual"));
+                jPN.Where(new TField("PN", "id"), OperadoresFiltros.Igual, new TField("CP", "PuestoActual"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("CP", "Empleado"));
@@ -160,9 +160,9 @@ namespace WELVAVEX.Planillas
                 q.From(jPA);
                 q.From(jPN);
 
-                q.Where(new TField("CP", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("CP", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("CP", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("CP", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("CP", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("CP", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 if (q.Open())
                 {
@@ -210,51 +210,51 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin jT = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                jT.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("T", "empresa"));
-                jT.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("T", "empleado"));
-                jT.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("T", "Numero"));
+                jT.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("T", "empresa"));
+                jT.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("T", "empleado"));
+                jT.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("T", "Numero"));
 
                 TJoin jAO = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AO");
-                jAO.Where(new TField("AO", "id"), OperadoresFiltros.igual, new TField("T", "AreaOrigen"));
+                jAO.Where(new TField("AO", "id"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
 
                 // Department ids are only unique within an area, so the join matches on Area as
                 // well as id. Sections and offices below extend the same composite key one level
                 // at a time.
                 TJoin jDO = new TJoin(TTipoJoin.Inner_Join, "PL_Departamentos", "DO");
-                jDO.Where(new TField("DO", "Area"), OperadoresFiltros.igual, new TField("T", "AreaOrigen"));
-                jDO.Where(new TField("DO", "id"), OperadoresFiltros.igual, new TField("T", "DeptoOrigen"));
+                jDO.Where(new TField("DO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
+                jDO.Where(new TField("DO", "id"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
 
                 TJoin jSO = new TJoin(TTipoJoin.Inner_Join, "PL_Secciones", "SO");
-                jSO.Where(new TField("SO", "Area"), OperadoresFiltros.igual, new TField("T", "AreaOrigen"));
-                jSO.Where(new TField("SO", "Depto"), OperadoresFiltros.igual, new TField("T", "DeptoOrigen"));
-                jSO.Where(new TField("SO", "id"), OperadoresFiltros.igual, new TField("T", "SeccionOrigen"));
+                jSO.Where(new TField("SO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
+                jSO.Where(new TField("SO", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
+                jSO.Where(new TField("SO", "id"), OperadoresFiltros.Igual, new TField("T", "SeccionOrigen"));
 
                 TJoin jOO = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "OO");
-                jOO.Where(new TField("OO", "Area"), OperadoresFiltros.igual, new TField("T", "AreaOrigen"));
-                jOO.Where(new TField("OO", "Depto"), OperadoresFiltros.igual, new TField("T", "DeptoOrigen"));
-                jOO.Where(new TField("OO", "Seccion"), OperadoresFiltros.igual, new TField("T", "SeccionOrigen"));
-                jOO.Where(new TField("OO", "id"), OperadoresFiltros.igual, new TField("T", "OficinaOrigen"));
+                jOO.Where(new TField("OO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
+                jOO.Where(new TField("OO", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
+                jOO.Where(new TField("OO", "Seccion"), OperadoresFiltros.Igual, new TField("T", "SeccionOrigen"));
+                jOO.Where(new TField("OO", "id"), OperadoresFiltros.Igual, new TField("T", "OficinaOrigen"));
 
 
                 // The destination joins mirror the origin joins with a second set of aliases. One
                 // table can then appear twice without a name clash.
                 TJoin jAD = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AD");
-                jAD.Where(new TField("AD", "id"), OperadoresFiltros.igual, new TField("T", "AreaDestino"));
+                jAD.Where(new TField("AD", "id"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
 
                 TJoin jDD = new TJoin(TTipoJoin.Inner_Join, "PL_Departamentos", "DD");
-                jDD.Where(new TField("DD", "Area"), OperadoresFiltros.igual, new TField("T", "AreaDestino"));
-                jDD.Where(new TField("DD", "id"), OperadoresFiltros.igual, new TField("T", "DeptoDestino"));
+                jDD.Where(new TField("DD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
+                jDD.Where(new TField("DD", "id"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
 
                 TJoin jSD = new TJoin(TTipoJoin.Inner_Join, "PL_Secciones", "SD");
-                jSD.Where(new TField("SD", "Area"), OperadoresFiltros.igual, new TField("T", "AreaDestino"));
-                jSD.Where(new TField("SD", "Depto"), OperadoresFiltros.igual, new TField("T", "DeptoDestino"));
-                jSD.Where(new TField("SD", "id"), OperadoresFiltros.igual, new TField("T", "SeccionDestino"));
+                jSD.Where(new TField("SD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
+                jSD.Where(new TField("SD", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
+                jSD.Where(new TField("SD", "id"), OperadoresFiltros.Igual, new TField("T", "SeccionDestino"));
 
                 TJoin jOD = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "OD");
-                jOD.Where(new TField("OD", "Area"), OperadoresFiltros.igual, new TField("T", "AreaDestino"));
-                jOD.Where(new TField("OD", "Depto"), OperadoresFiltros.igual, new TField("T", "DeptoDestino"));
-                jOD.Where(new TField("OD", "Seccion"), OperadoresFiltros.igual, new TField("T", "SeccionDestino"));
-                jOD.Where(new TField("OD", "id"), OperadoresFiltros.igual, new TField("T", "OficinaDestino"));
+                jOD.Where(new TField("OD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
+                jOD.Where(new TField("OD", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
+                jOD.Where(new TField("OD", "Seccion"), OperadoresFiltros.Igual, new TField("T", "SeccionDestino"));
+                jOD.Where(new TField("OD", "id"), OperadoresFiltros.Igual, new TField("T", "OficinaDestino"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("AC", "Empleado"));
@@ -291,9 +291,9 @@ namespace WELVAVEX.Planillas
 
                 // Filtering on AC rather than T gives the same match, because the join already
                 // ties both tables on these three keys.
-                q.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));                
+                q.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));                
 
                 if (q.Open())
                 {
@@ -345,9 +345,9 @@ namespace WELVAVEX.Planillas
                 if (Version == "V")
                 {
                     TJoin jV = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                    jV.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("V", "empresa"));
-                    jV.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("V", "empleado"));
-                    jV.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("V", "Numero"));
+                    jV.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("V", "empresa"));
+                    jV.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("V", "empleado"));
+                    jV.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("V", "Numero"));
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
                     q.Selected(new TField("V","Empleado"));
@@ -369,9 +369,9 @@ namespace WELVAVEX.Planillas
                     q.From(new TFrom("rh_vacaciones", "V", true));
                     q.From(jV);
 
-                    q.Where(new TField("V", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("V", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("V", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("V", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("V", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("V", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -432,9 +432,9 @@ namespace WELVAVEX.Planillas
                     q.From(new TFrom("pl_parametrosgenerales", "G", true));
                     q.From(new TFrom("RH_AccionPeriodicoEncabezado","E",true));
 
-                    q.Where(new TField("E", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("E", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("E", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("E", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("E", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -490,17 +490,17 @@ namespace WELVAVEX.Planillas
                 {
 
                     TJoin jPC = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                    jPC.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("CA", "empresa"));
-                    jPC.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("CA", "empleado"));
-                    jPC.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("CA", "Numero"));
+                    jPC.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("CA", "empresa"));
+                    jPC.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("CA", "empleado"));
+                    jPC.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("CA", "Numero"));
 
                     // Both category names come from pl_categoria by Id through two aliases. A
                     // missing category on either side returns no row.
                     TJoin jPL = new TJoin(TTipoJoin.Inner_Join, "pl_categoria", "CO");
-                    jPL.Where(new TField("CO", "Id"), OperadoresFiltros.igual, new TField("CA", "CategoriaOrigen"));
+                    jPL.Where(new TField("CO", "Id"), OperadoresFiltros.Igual, new TField("CA", "CategoriaOrigen"));
 
                     TJoin jN = new TJoin(TTipoJoin.Inner_Join, "pl_categoria", "CD");
-                    jN.Where(new TField("CD", "Id"), OperadoresFiltros.igual, new TField("CA", "CategoriaDestino"));
+                    jN.Where(new TField("CD", "Id"), OperadoresFiltros.Igual, new TField("CA", "CategoriaDestino"));
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
                     q.Selected(new TField("AC", "Empleado"));
@@ -517,9 +517,9 @@ namespace WELVAVEX.Planillas
                     q.From(jPL);
                     q.From(jN);
 
-                    q.Where(new TField("CA", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("CA", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("CA", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("CA", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("CA", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("CA", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -565,9 +565,9 @@ namespace WELVAVEX.Planillas
                 if (Version == "V")
                 {
                     TJoin jP = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                    jP.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("P", "empresa"));
-                    jP.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("P", "empleado"));
-                    jP.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("P", "Numero"));
+                    jP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("P", "empresa"));
+                    jP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("P", "empleado"));
+                    jP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("P", "Numero"));
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
                     q.Selected(new TField("AC", "Empleado"));
@@ -587,9 +587,9 @@ namespace WELVAVEX.Planillas
                     q.From(new TFrom("rh_permisos", "P", true));
                     q.From(jP);
 
-                    q.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -634,9 +634,9 @@ namespace WELVAVEX.Planillas
 
                     q.From(new TFrom("RH_AccionPeriodicoEncabezado","E",true));
 
-                    q.Where(new TField("E", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("E", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("E", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("E", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("E", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -689,10 +689,10 @@ namespace WELVAVEX.Planillas
             q.Selected(new TField("P","Tipo","Tipo"));
 
             q.From(new TFrom("RH_Permisos", "P", true));
-            q.Where(new TField("P", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
+            q.Where(new TField("P", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
             // Estado is sent as a one-character string to match a text column.
-            q.Where(new TField("P", "Estado"), OperadoresFiltros.igual, new TValue(Estado.ToString()));
-            q.Where(new TField("P", "Tipo"), OperadoresFiltros.igual, new TValue(Tipo));
+            q.Where(new TField("P", "Estado"), OperadoresFiltros.Igual, new TValue(Estado.ToString()));
+            q.Where(new TField("P", "Tipo"), OperadoresFiltros.Igual, new TValue(Tipo));
             // Mes must be at least the start month and at most the end month. For example, Desde
             // 15/03 and Hasta 10/05 match Mes 4. The month and year tests are independent, so a
             // range from 01/12 to 15/01 matches no month.
@@ -755,12 +755,12 @@ namespace WELVAVEX.Planillas
                 if (Version == "V")
                 {
                     TJoin jI = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
-                    jI.Where(new TField("AC", "empresa"), OperadoresFiltros.igual, new TField("I", "empresa"));
-                    jI.Where(new TField("AC", "empleado"), OperadoresFiltros.igual, new TField("I", "empleado"));
-                    jI.Where(new TField("AC", "Numero"), OperadoresFiltros.igual, new TField("I", "Numero"));
+                    jI.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                    jI.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
+                    jI.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("I", "Numero"));
 
                     TJoin jTI = new TJoin(TTipoJoin.Inner_Join, "RH_TipoIncapacidad", "TI");
-                    jTI.Where(new TField("TI", "Id"), OperadoresFiltros.igual, new TField("I", "Tipo"));
+                    jTI.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
 
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
@@ -779,9 +779,9 @@ namespace WELVAVEX.Planillas
                     q.From(jI);
                     q.From(jTI);
 
-                    q.Where(new TField("I", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("I", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("I", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("I", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("I", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -812,7 +812,7 @@ namespace WELVAVEX.Planillas
                 {
                     // In the "N" layout the type id comes from the header's Tipo column.
                     TJoin jI = new TJoin(TTipoJoin.Inner_Join,"RH_TipoIncapacidad","TI");
-                    jI.Where(new TField("TI", "Id"), OperadoresFiltros.igual, new TField("E", "Tipo"));                   
+                    jI.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("E", "Tipo"));                   
                     
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
@@ -831,9 +831,9 @@ namespace WELVAVEX.Planillas
                     q.From(new TFrom("RH_AccionPeriodicoEncabezado", "E", true));
                     q.From(jI);
 
-                    q.Where(new TField("E", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("E", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("E", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("E", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("E", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -879,10 +879,10 @@ namespace WELVAVEX.Planillas
             // the join condition, so a detail in state 'N' counts as no match rather than dropping
             // the row.
             TJoin jD = new TJoin(TTipoJoin.Left_Join, "RH_AccionPeriodicoDetalle", "A");
-            jD.Where(new TField("A", "empresa"), OperadoresFiltros.igual, new TField("I", "empresa"));
-            jD.Where(new TField("A", "empleado"), OperadoresFiltros.igual, new TField("I", "empleado"));
-            jD.Where(new TField("A", "idDetalle"), OperadoresFiltros.igual, new TField("I", "idDetalleAP"));
-            jD.Where(new TField("A", "Estado"), OperadoresFiltros.diferente, new TValue("N"));
+            jD.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+            jD.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
+            jD.Where(new TField("A", "idDetalle"), OperadoresFiltros.Igual, new TField("I", "idDetalleAP"));
+            jD.Where(new TField("A", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
 
             TQuery q = new TQuery(_Transaccion.Conexion);
             q.Selected(new TField("I", "Empresa"));
@@ -899,7 +899,7 @@ namespace WELVAVEX.Planillas
             q.From(new TFrom("RH_Incapacidad", "I", true));
             q.From(jD);
 
-            q.Where(new TField("I", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));            
+            q.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));            
             // The dates tested are the detail's (A), not the sick leave's. When no detail matched,
             // A's dates are NULL, the comparisons are not true, and the row is excluded.
             q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("", "datepart(month,A.Desde)"));
@@ -968,9 +968,9 @@ namespace WELVAVEX.Planillas
 
                 q.From(new TFrom("RH_AccionPersonal", "AP", true));
 
-                q.Where(new TField("AP", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("AP", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("AP", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 if (q.Open())
                 {
@@ -1013,7 +1013,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin jTA = new TJoin(TTipoJoin.Inner_Join, "RH_TipoAccionInformativa", "TI");
-                jTA.Where(new TField("TI", "Id"), OperadoresFiltros.igual, new TField("AP", "TipoAccionInformativa"));                
+                jTA.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("AP", "TipoAccionInformativa"));                
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("AP", "Empleado"));
@@ -1027,9 +1027,9 @@ namespace WELVAVEX.Planillas
                 q.From(new TFrom("RH_AccionPersonal", "AP", true));
                 q.From(jTA);
 
-                q.Where(new TField("AP", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("AP", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("AP", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 if (q.Open())
                 {
@@ -1074,9 +1074,9 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin jR = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AP");
-                jR.Where(new TField("AP", "empresa"), OperadoresFiltros.igual, new TField("RE", "empresa"));
-                jR.Where(new TField("AP", "empleado"), OperadoresFiltros.igual, new TField("RE", "empleado"));
-                jR.Where(new TField("AP", "Numero"), OperadoresFiltros.igual, new TField("RE", "Numero"));
+                jR.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("RE", "empresa"));
+                jR.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("RE", "empleado"));
+                jR.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TField("RE", "Numero"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("AP", "Empleado"));
@@ -1093,9 +1093,9 @@ namespace WELVAVEX.Planillas
                 q.From(new TFrom("rh_Recargos", "RE", true));                
                 q.From(jR);
 
-                q.Where(new TField("RE", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("RE", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("RE", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("RE", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("RE", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("RE", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 if (q.Open())
                 {
@@ -1149,26 +1149,26 @@ namespace WELVAVEX.Planillas
                 // joins after it are inner joins on EM columns, so if the employee is missing or
                 // has no location, the row is dropped anyway.
                 TJoin jE = new TJoin(TTipoJoin.Left_Join, "pl_empleados", "EM");
-                jE.Where(new TField("EM", "empresa"), OperadoresFiltros.igual, new TField("AP", "empresa"));
-                jE.Where(new TField("EM", "empleado"), OperadoresFiltros.igual, new TField("AP", "empleado"));                
+                jE.Where(new TField("EM", "empresa"), OperadoresFiltros.Igual, new TField("AP", "empresa"));
+                jE.Where(new TField("EM", "empleado"), OperadoresFiltros.Igual, new TField("AP", "empleado"));                
 
                 TJoin jAR = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AR");
-                jAR.Where(new TField("AR", "Id"), OperadoresFiltros.igual, new TField("EM", "area")); 
+                jAR.Where(new TField("AR", "Id"), OperadoresFiltros.Igual, new TField("EM", "area")); 
 
                 TJoin jD = new TJoin(TTipoJoin.Inner_Join, "pl_departamentos", "DE");
-                jD.Where(new TField("DE", "Area"), OperadoresFiltros.igual, new TField("EM", "Area"));
-                jD.Where(new TField("DE", "Id"), OperadoresFiltros.igual, new TField("EM", "Depto"));
+                jD.Where(new TField("DE", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
+                jD.Where(new TField("DE", "Id"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
 
                 TJoin jS = new TJoin(TTipoJoin.Inner_Join, "pl_secciones", "SE");
-                jS.Where(new TField("SE", "Area"), OperadoresFiltros.igual, new TField("EM", "Area"));
-                jS.Where(new TField("SE", "Depto"), OperadoresFiltros.igual, new TField("EM", "Depto"));
-                jS.Where(new TField("SE", "Id"), OperadoresFiltros.igual, new TField("EM", "Seccion"));
+                jS.Where(new TField("SE", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
+                jS.Where(new TField("SE", "Depto"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
+                jS.Where(new TField("SE", "Id"), OperadoresFiltros.Igual, new TField("EM", "Seccion"));
 
                 TJoin jO = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "O");
-                jO.Where(new TField("O", "Area"), OperadoresFiltros.igual, new TField("EM", "Area"));
-                jO.Where(new TField("O", "Depto"), OperadoresFiltros.igual, new TField("EM", "Depto"));
-                jO.Where(new TField("O", "Seccion"), OperadoresFiltros.igual, new TField("EM", "Seccion"));
-                jO.Where(new TField("O", "Id"), OperadoresFiltros.igual, new TField("EM", "Oficina"));
+                jO.Where(new TField("O", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
+                jO.Where(new TField("O", "Depto"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
+                jO.Where(new TField("O", "Seccion"), OperadoresFiltros.Igual, new TField("EM", "Seccion"));
+                jO.Where(new TField("O", "Id"), OperadoresFiltros.Igual, new TField("EM", "Oficina"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("AP", "Empleado"));
@@ -1190,9 +1190,9 @@ namespace WELVAVEX.Planillas
                 q.From(jS);
                 q.From(jO);
 
-                q.Where(new TField("AP", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("AP", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("AP", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                q.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                 if (q.Open())
                 {
@@ -1253,9 +1253,9 @@ namespace WELVAVEX.Planillas
 
                     q.From(new TFrom("RH_Suspencion", "S", true));
 
-                    q.Where(new TField("S", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("S", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("S", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("S", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("S", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("S", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -1301,9 +1301,9 @@ namespace WELVAVEX.Planillas
 
                     q.From(new TFrom("RH_AccionPeriodicoEncabezado", "E", true));                    
 
-                    q.Where(new TField("E", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                    q.Where(new TField("E", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                    q.Where(new TField("E", "Numero"), OperadoresFiltros.igual, new TValue(NumeroAccion));
+                    q.Where(new TField("E", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                    q.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                    q.Where(new TField("E", "Numero"), OperadoresFiltros.Igual, new TValue(NumeroAccion));
 
                     if (q.Open())
                     {
@@ -1434,10 +1434,10 @@ namespace WELVAVEX.Planillas
                 q.From(new TFrom("RH_AccionPersonal", "AP", true));
 
 
-                q.Where(new TField("AP", "empleado"), OperadoresFiltros.igual, new TValue(empleado_id));
-                q.Where(new TField("AP", "empresa"), OperadoresFiltros.igual, new TValue(empresa_id));
-                q.Where(new TField("AP", "Estado"), OperadoresFiltros.diferente, new TValue("N"));
-                q.Where(new TField("AP", "Tipo"), OperadoresFiltros.igual, new TValue(tipoAccion));
+                q.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                q.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                q.Where(new TField("AP", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
+                q.Where(new TField("AP", "Tipo"), OperadoresFiltros.Igual, new TValue(tipoAccion));
 
                 if (q.Open())
                 {

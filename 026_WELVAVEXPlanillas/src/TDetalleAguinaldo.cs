@@ -33,7 +33,7 @@ namespace WELVAVEX.Planillas
             // The inner join drops salary-book months whose employee, company and year have no
             // pl_aguinaldo row; the bonus and accumulated columns repeat on every month of the
             // same year.
-            TJoin join = new TJoin(TTipoJoin.INNER, "pl_aguinaldo", "AG");
+            TJoin join = new TJoin(TTipoJoin.Inner, "pl_aguinaldo", "AG");
             join.Where(new TField("AG", "empresa"), OperadoresFiltros.Igual, new TField("L", "empresa"));
             join.Where(new TField("AG", "empleado"), OperadoresFiltros.Igual, new TField("L", "empleado"));
             join.Where(new TField("AG", "Ano"), OperadoresFiltros.Igual, new TField("L", "Ano"));
@@ -55,7 +55,7 @@ namespace WELVAVEX.Planillas
                 qConsulta.Where(new TField("L", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
                 // Both bounds build the same Ano*100+Mes key, one through the expression objects
                 // and one as raw SQL; changing one without the other shifts the period window.
-                qConsulta.Where(new TCast(new TExpOperation(new TExpOperation(new TField("L", "Ano"), OperacionExp.Multiplicacion, new TValue(100)), OperacionExp.Suma, new TField("L", "Mes")), TypeField.INT), OperadoresFiltros.Mayor, new TValue(Desde));
+                qConsulta.Where(new TCast(new TExpOperation(new TExpOperation(new TField("L", "Ano"), OperacionExp.Multiplicacion, new TValue(100)), OperacionExp.Suma, new TField("L", "Mes")), TypeField.Int), OperadoresFiltros.Mayor, new TValue(Desde));
                 qConsulta.Where(new TField("", "Cast((L.Ano * 100) + L.mes as int)"), OperadoresFiltros.MenorOIgual, new TValue(Hasta));
 
                 if (qConsulta.Open())
@@ -204,7 +204,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         public bool getTotalAguinaldo(int empresa_id, int empleado_id,int AnoIni, int AnoFin)
         {
-            TJoin join = new TJoin(TTipoJoin.INNER, "Pl_Empleados", "E");
+            TJoin join = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
             join.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("L", "Empresa"));
             join.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("L", "Empleado"));
 

@@ -36,7 +36,7 @@ namespace WELVAVEX.Planillas
             {
                 // The join matches on company as well as on id, so a concept id is resolved only
                 // within the employee's own company.
-                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.INNER_JOIN, "PL_Ingresos_Deducciones", "I");
+                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner_Join, "PL_Ingresos_Deducciones", "I");
                 jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Equal, new TField("I", "empresa"));
                 jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Equal, new TField("I", "id"));
 
@@ -134,7 +134,7 @@ namespace WELVAVEX.Planillas
             try
             {
 
-                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.INNER_JOIN, "PL_Ingresos_Deducciones", "I");
+                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner_Join, "PL_Ingresos_Deducciones", "I");
                 jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Equal, new TField("I", "empresa"));
                 jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Equal, new TField("I", "id"));
                 // Unlike the display query, this join also requires the concept's own Tipo to
@@ -198,11 +198,11 @@ namespace WELVAVEX.Planillas
                     {
                         if (pParam.Anno > 0)
                         {
-                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Year), OperadoresFiltros.Equal, new TValue(pParam.Anno));
+                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Year, ""), OperadoresFiltros.Equal, new TValue(pParam.Anno));
                         }
                         if (pParam.Mes > 0)
                         {
-                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Month), OperadoresFiltros.Equal, new TValue(pParam.Mes));
+                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Month, ""), OperadoresFiltros.Equal, new TValue(pParam.Mes));
                         }
                     }
                 }

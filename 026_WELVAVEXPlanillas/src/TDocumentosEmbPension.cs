@@ -214,11 +214,11 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jEmpleado = new TJoin(TTipoJoin.INNER_JOIN, "PL_Empleados", "E");
+                TJoin jEmpleado = new TJoin(TTipoJoin.Inner_Join, "PL_Empleados", "E");
                 jEmpleado.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Equal, new TField("E", "Empresa"));
                 jEmpleado.Where(new TField("DEP", "Empleado"), OperadoresFiltros.Equal, new TField("E", "Empleado"));
 
-                TJoin jPensiones = new TJoin(TTipoJoin.INNER_JOIN, "PL_EmbargosPensiones", "AP");
+                TJoin jPensiones = new TJoin(TTipoJoin.Inner_Join, "PL_EmbargosPensiones", "AP");
                 jPensiones.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Equal, new TField("AP", "Empresa"));
                 // The document's Numero_Pension is matched against the Embargo column of the
                 // garnishment table, within the same company.

@@ -144,7 +144,7 @@ namespace WELVAVEX.Planillas
                         this.cols.TipoPlanilla = query.Data.Rows[0].Field<int>("TipoPlanilla");
                         this.cols.Estado = query.Data.Rows[0].Field<string>("Estado");
                         this.cols.email = query.Data.Rows[0].Field<string>("Email");
-                        this.cols.password = query.Data.Rows[0].Field<string>("Password");
+                        this.cols.Password = query.Data.Rows[0].Field<string>("Password");
                         this.cols.CambiaPassword = query.Data.Rows[0].Field<bool>("CambiaPassword");
                         this.cols.UsuarioBloqueado = query.Data.Rows[0].Field<bool>("Usuario_Bloqueado");
                         this.cols.DiasVacaciones = query.Data.Rows[0].Field<decimal>("DiasVac");
@@ -563,7 +563,7 @@ namespace WELVAVEX.Planillas
                 query.SetValue("fec_IniCesantia", new TValue(cols.fec_IniCesantia));
                 query.SetValue("Est_Civil", new TValue(cols.Est_Civil));
                 query.SetValue("Cant_hijos", new TValue(cols.Cant_hijos));
-                query.SetValue("estado", new TValue(cols.estado));
+                query.SetValue("estado", new TValue(cols.Estado));
                 query.SetValue("sexo", new TValue(cols.sexo));
                 query.SetValue("email", new TValue(cols.email));
                 query.SetValue("Apartado", new TValue(cols.Apartado));
@@ -663,7 +663,7 @@ namespace WELVAVEX.Planillas
                 query.Table = "PL_Empleados";
 
 
-                query.SetValue("Estado", new TValue(cols.estado));
+                query.SetValue("Estado", new TValue(cols.Estado));
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
@@ -1119,7 +1119,7 @@ namespace WELVAVEX.Planillas
                 query.Into("fec_IniCesantia", new TValue(cols.fec_IniCesantia));
                 query.Into("Est_Civil", new TValue(cols.Est_Civil));
                 query.Into("Cant_hijos", new TValue(cols.Cant_hijos));
-                query.Into("estado", new TValue(cols.estado));
+                query.Into("estado", new TValue(cols.Estado));
                 query.Into("sexo", new TValue(cols.sexo));
                 query.Into("email", new TValue(cols.email));
                 query.Into("Apartado", new TValue(cols.Apartado));
@@ -2775,7 +2775,7 @@ namespace WELVAVEX.Planillas
             cols.fec_IniCesantia = pItem.Table.Columns.Contains("fec_IniCesantia") ? pItem.Field<DateTime>("fec_IniCesantia") : DateTime.Parse("1900/01/01");
             cols.Est_Civil = pItem.Table.Columns.Contains("Est_Civil") ? pItem.Field<int>("Est_Civil") : 0;
             cols.Cant_hijos = pItem.Table.Columns.Contains("Cant_hijos") ? pItem.Field<int>("Cant_hijos") : 0;
-            cols.estado = pItem.Table.Columns.Contains("estado") ? pItem.Field<string>("estado") : "";
+            cols.Estado = pItem.Table.Columns.Contains("estado") ? pItem.Field<string>("estado") : "";
             cols.sexo = pItem.Table.Columns.Contains("sexo") ? pItem.Field<string>("sexo") : "";
             cols.email = pItem.Table.Columns.Contains("email") ? pItem.Field<string>("email") : "";
             cols.Apartado = pItem.Table.Columns.Contains("Apartado") ? pItem.Field<string>("Apartado") : "";

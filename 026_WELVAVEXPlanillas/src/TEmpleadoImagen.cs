@@ -32,12 +32,12 @@ namespace WELVAVEX.Planillas
                 Q.Table = "PL_Empleado_Imagen";
                 Q.SetValue("Nombre", new TValue(Cols.Nombre));
                 Q.SetValue("Fecha_Ultima_Actualizacion", new TGetDate());
-                Q.Where(new TField("Empresa"), OperadoresFiltros.IGUAL, new TValue(Cols.Empresa));
-                Q.Where(new TField("Empleado"), OperadoresFiltros.IGUAL, new TValue(Cols.Empleado));
+                Q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Q.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
                 if (Q.Execute() == false)
                 {
-                    var result = Metodos.Save_Msg(this, Q.MSG_Error,"Modificar");
+                    Metodos.Save_Msg(this, Q.MSG_Error,"Modificar");
                     MsgError = Q.MSG_Error;
                     R = false;
                 }
@@ -46,7 +46,7 @@ namespace WELVAVEX.Planillas
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message, "Modificar");
+                Metodos.Save_Msg(this, e.Message, "Modificar");
                 MsgError = e.Message;
                 return false;
             }
@@ -63,12 +63,12 @@ namespace WELVAVEX.Planillas
                 TDelete Q = new TDelete(_Transaccion.Conexion);
 
                 Q.Table = "PL_Empleado_Imagen";
-                Q.Where(new TField("Empresa"), OperadoresFiltros.IGUAL, new TValue(Cols.Empresa));
-                Q.Where(new TField("Empleado"), OperadoresFiltros.IGUAL, new TValue(Cols.Empleado));
+                Q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Q.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
                 if (Q.Execute() == false)
                 {
-                    var result = Metodos.Save_Msg(this, Q.MSG_Error, "Eliminar");
+                    Metodos.Save_Msg(this, Q.MSG_Error, "Eliminar");
                     MsgError = Q.MSG_Error;
                     R = false;
                 }
@@ -77,7 +77,7 @@ namespace WELVAVEX.Planillas
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message, "Eliminar");
+                Metodos.Save_Msg(this, e.Message, "Eliminar");
                 MsgError = e.Message;
                 return false;
             }
@@ -102,8 +102,8 @@ namespace WELVAVEX.Planillas
 
 
                 Q.From(new TFrom("PL_Empleado_Imagen", "A", true));
-                Q.Where(new TField("A", "Empresa"), OperadoresFiltros.IGUAL, new TValue(Cols.Empresa));
-                Q.Where(new TField("A", "Empleado"), OperadoresFiltros.IGUAL, new TValue(Cols.Empleado));
+                Q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Q.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
                 if (Q.Open() == true)
                 {
                     if (Q.RowCount > 0)
@@ -116,7 +116,7 @@ namespace WELVAVEX.Planillas
                     }
                     else
                     {
-                        var result = Metodos.Save_Msg(this, "No se encontró el registro","ListKey");
+                        Metodos.Save_Msg(this, "No se encontró el registro","ListKey");
                         // MsgError takes the query's error text here, not the not-found message
                         // that was logged.
                         MsgError = Q.MSG_Error;
@@ -125,14 +125,14 @@ namespace WELVAVEX.Planillas
                 }
                 else
                 {
-                    var result = Metodos.Save_Msg(this, Q.MSG_Error, "ListKey");
+                    Metodos.Save_Msg(this, Q.MSG_Error, "ListKey");
                     MsgError = Q.MSG_Error;
                     return false;
                 }
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message,"ListKey");
+                Metodos.Save_Msg(this, e.Message,"ListKey");
                 MsgError = e.Message;
                 return false;
             }
@@ -188,7 +188,7 @@ namespace WELVAVEX.Planillas
                     Q2.SetValue("Nombre", new TValue(Cols.Nombre));
                     // The rename targets the single row by Consecutivo, not by company and
                     // employee.
-                    Q2.Where(new TField("Consecutivo"), OperadoresFiltros.IGUAL, new TValue(Cols.Consecutivo));
+                    Q2.Where(new TField("Consecutivo"), OperadoresFiltros.Igual, new TValue(Cols.Consecutivo));
 
                     if (Q2.Execute() == false)
                     {
@@ -200,7 +200,7 @@ namespace WELVAVEX.Planillas
                 }
                 else
                 {
-                    var result = Metodos.Save_Msg(this, Q.MSG_Error, "Guardar");
+                    Metodos.Save_Msg(this, Q.MSG_Error, "Guardar");
                     MsgError = Q.MSG_Error;
                     R = false;
                 }
@@ -209,7 +209,7 @@ namespace WELVAVEX.Planillas
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message, "Guardar");
+                Metodos.Save_Msg(this, e.Message, "Guardar");
                 MsgError = e.Message;
                 return false;
             }
@@ -237,20 +237,20 @@ namespace WELVAVEX.Planillas
                 Q.From(new TFrom("PL_Empleado_Imagen", "A", true));
                 if (pParam.Id > 0)
                 {
-                    Q.Where(new TField("A", "Consecutivo"), OperadoresFiltros.IGUAL, new TValue(pParam.Id));
+                    Q.Where(new TField("A", "Consecutivo"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 
                 if (pParam.Empresa > 0)
                 {
-                    Q.Where(new TField("A", "Empresa"), OperadoresFiltros.IGUAL, new TValue(pParam.Empresa));
+                    Q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    Q.Where(new TField("A", "Empleado"), OperadoresFiltros.IGUAL, new TValue(pParam.Empleado));
+                    Q.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if(pParam.Nombre != null && pParam.Nombre != "")
                 {
-                    Q.Where(new TField("A", "Nombre"), OperadoresFiltros.IGUAL, new TValue(pParam.Nombre));
+                    Q.Where(new TField("A", "Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
 
                 if (Q.Open() == true)
@@ -275,14 +275,14 @@ namespace WELVAVEX.Planillas
                 }
                 else
                 {
-                    var result = Metodos.Save_Msg(this, Q.MSG_Error, "Listar");
+                    Metodos.Save_Msg(this, Q.MSG_Error, "Listar");
                     MsgError = Q.MSG_Error;
                     return false;
                 }
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message, "Listar");
+                Metodos.Save_Msg(this, e.Message, "Listar");
                 MsgError = e.Message;
                 return false;
             }
@@ -353,7 +353,7 @@ namespace WELVAVEX.Planillas
             }
             catch (Exception e)
             {
-                var result = Metodos.Save_Msg(this, e.Message,"Next_Identity");
+                Metodos.Save_Msg(this, e.Message,"Next_Identity");
                 MsgError = e.Message;
                 return -1;
             }

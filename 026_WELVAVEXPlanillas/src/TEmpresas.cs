@@ -1,4 +1,3 @@
-using ADO_Templates;
 using System;
 using System.Collections.Generic;
 using System.Data;

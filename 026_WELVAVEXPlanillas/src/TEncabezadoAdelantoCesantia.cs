@@ -1,5 +1,5 @@
 using WELVAVEX.AccesoTablas;
-using LD.Mensajes;
+using WELVAVEX.Mensajes;
 using WELVAVEX.Planillas;
 using System;
 using System.Collections.Generic;

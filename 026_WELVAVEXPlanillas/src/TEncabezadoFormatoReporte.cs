@@ -1,6 +1,6 @@
 using WELVAVEX.AccesoTablas;
-using WELVAVEX.AccesoDatos.Clases;
-using LD.Mensajes;
+using WELVAVEX.AccesoDatos;
+using WELVAVEX.Mensajes;
 using WELVAVEX.Planillas;
 using System;
 using System.Collections.Generic;

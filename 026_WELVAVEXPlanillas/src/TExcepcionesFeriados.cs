@@ -165,7 +165,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 bool result = true;
-                WELVAVEX.AccesoTablas.TInsert SQLInsert = new WELVAVEX.AccesoTablas.TInsert(this._Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TInsert SQLInsert = new WELVAVEX.AccesoDatos.TInsert(this._Transaccion.Conexion);
                 SQLInsert.Table = "PL_ExcepcionesFeriados";
                 SQLInsert.Into("Empresa", new TValue(Cols.Empresa));
                 SQLInsert.Into("Dia", new TValue(Cols.Dia));
@@ -203,7 +203,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 List<TRegExcepcionesFeriados> Items = new List<TRegExcepcionesFeriados>();
-                WELVAVEX.AccesoTablas.TQuery SQLdc = new WELVAVEX.AccesoTablas.TQuery(this._Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TQuery SQLdc = new WELVAVEX.AccesoDatos.TQuery(this._Transaccion.Conexion);
                 SQLdc.Selected(new TField("A", "Empresa"));
                 SQLdc.Selected(new TField("A", "Dia"));
                 SQLdc.Selected(new TField("A", "Mes"));
@@ -313,7 +313,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 int vNumReg = -1;
-                WELVAVEX.AccesoTablas.TStoreProcedure Procedure = new WELVAVEX.AccesoTablas.TStoreProcedure(_Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TStoreProcedure Procedure = new WELVAVEX.AccesoDatos.TStoreProcedure(_Transaccion.Conexion);
                 Procedure.ResultData = true;
                 Procedure.SpName = "PL_Consecutivo";
                 if (Procedure.Execute())

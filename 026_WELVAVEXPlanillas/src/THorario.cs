@@ -139,7 +139,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 bool result = true;
-                WELVAVEX.AccesoTablas.TInsert SQLInsert = new WELVAVEX.AccesoTablas.TInsert(this._Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TInsert SQLInsert = new WELVAVEX.AccesoDatos.TInsert(this._Transaccion.Conexion);
                 SQLInsert.Table = "Pl_Horario";
                 SQLInsert.Into("TipoJornada", new TValue(Cols.TipoJornada));
                 SQLInsert.Into("Dia", new TValue(Cols.Dia));
@@ -171,7 +171,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 List<TRegHorario> Items = new List<TRegHorario>();
-                WELVAVEX.AccesoTablas.TQuery SQLdc = new WELVAVEX.AccesoTablas.TQuery(this._Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TQuery SQLdc = new WELVAVEX.AccesoDatos.TQuery(this._Transaccion.Conexion);
                 SQLdc.Selected(new TField("A", "TipoJornada"));
                 SQLdc.Selected(new TField("A", "Dia"));
                 SQLdc.Selected(new TField("A", "Hora"));
@@ -264,7 +264,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 int vNumReg = -1;
-                WELVAVEX.AccesoTablas.TStoreProcedure Procedure = new WELVAVEX.AccesoTablas.TStoreProcedure(_Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TStoreProcedure Procedure = new WELVAVEX.AccesoDatos.TStoreProcedure(_Transaccion.Conexion);
                 Procedure.ResultData = true;
                 Procedure.SpName = "PL_Consecutivo";
                 if (Procedure.Execute())

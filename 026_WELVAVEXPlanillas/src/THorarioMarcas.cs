@@ -4,7 +4,6 @@ using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Comunicaciones;
 using WELVAVEX.Mensajes;
-using WELVAVEX.NotaDebito.Comunes;
 using System.Collections.Generic;
 
 namespace WELVAVEX.Planillas

@@ -88,8 +88,8 @@ namespace WELVAVEX.Planillas
 				vQry.From(new TFrom("PLMarca_Registro_Marcas", "A", true));
 				vQry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(param.Empresa));
 				vQry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(param.Empleado));
-				vQry.Where(new TField("A", "FechaMarca"), OperadoresFiltros.MayorOigual, new TValue(param.FechaDesde));
-				vQry.Where(new TField("A", "FechaMarca"), OperadoresFiltros.MenorOigual, new TValue(param.FechaHasta));
+				vQry.Where(new TField("A", "FechaMarca"), OperadoresFiltros.MayorOIgual, new TValue(param.FechaDesde));
+				vQry.Where(new TField("A", "FechaMarca"), OperadoresFiltros.MenorOIgual, new TValue(param.FechaHasta));
 				vQry.Where(new TField("A", "Dia"), OperadoresFiltros.Igual, new TValue(param.Numero));
 				if (vQry.Open())
 				{

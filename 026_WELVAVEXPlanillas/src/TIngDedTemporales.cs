@@ -349,11 +349,11 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                WELVAVEX.AccesoTablas.TJoin JoinEmpleado = new WELVAVEX.AccesoTablas.TJoin(WELVAVEX.AccesoTablas.TTipoJoin.InnerJoin, "Pl_Empleados", "E");
+                WELVAVEX.AccesoDatos.TJoin JoinEmpleado = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Pl_Empleados", "E");
                 JoinEmpleado.Where(new TField("IT", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
                 JoinEmpleado.Where(new TField("IT", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
-                WELVAVEX.AccesoTablas.TJoin JoinIngDed = new WELVAVEX.AccesoTablas.TJoin(WELVAVEX.AccesoTablas.TTipoJoin.InnerJoin, "Pl_Ingresos_deducciones", "I");
+                WELVAVEX.AccesoDatos.TJoin JoinIngDed = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Pl_Ingresos_deducciones", "I");
                 JoinIngDed.Where(new TField("IT", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
                 JoinIngDed.Where(new TField("IT", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("I", "ID"));
                 JoinIngDed.Where(new TField("IT", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
@@ -498,7 +498,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 int vConsecutivo = -1;
-                WELVAVEX.AccesoTablas.TStoreProcedure Proced = new WELVAVEX.AccesoTablas.TStoreProcedure(base._Transaccion.Conexion);
+                WELVAVEX.AccesoDatos.TStoreProcedure Proced = new WELVAVEX.AccesoDatos.TStoreProcedure(base._Transaccion.Conexion);
                 Proced.ResultData = true;
                 if (Proced.Execute())
                 {

@@ -172,7 +172,7 @@ namespace WELVAVEX.Planillas
                 tQuery.Selected(new TField("A", "Centro_Costo4"));
                 tQuery.Selected(new TField("A", "Centro_Costo5"));
                 // pLock is passed as true to TFrom for this read.
-                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pLock: true));
+                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pWith_Hint: true));
                 tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
                 tQuery.Where(new TField("A", "Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
                 tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros._Igual, new TValue(this.Cols.Tipo));
@@ -293,7 +293,7 @@ namespace WELVAVEX.Planillas
                 tQuery.Selected(new TField("A", "Centro_Costo3"));
                 tQuery.Selected(new TField("A", "Centro_Costo4"));
                 tQuery.Selected(new TField("A", "Centro_Costo5"));
-                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pLock: true));
+                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pWith_Hint: true));
                 // Each filter is added only when its value is set: company or Id above zero, type
                 // or class not null or empty. If none is set, every concept of every company is
                 // listed.
@@ -382,7 +382,7 @@ namespace WELVAVEX.Planillas
                 tQuery.Selected(new TField("A", "Centro_Costo5"));
                 tQuery.Selected(nMonto);
 
-                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pLock: true));
+                tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pWith_Hint: true));
                 tQuery.From(joinSql);
                 if (pParam.Empresa > 0) tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
                 // These two filters apply to columns of the joined table. They are only added when

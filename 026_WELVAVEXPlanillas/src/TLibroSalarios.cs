@@ -686,7 +686,7 @@ namespace WELVAVEX.Planillas
                 }
                 // An empty alias orders by the computed NomCompleto alias rather than by a table
                 // column.
-                vSql.OrdenBy("", "NomCompleto", TipoOrden.Asc);
+                vSql.OrdenBy("", "NomCompleto", TipoOrden.ASC);
                 if (vSql.Open())
                 {
                     if (vSql.RowCount > 0)
@@ -783,7 +783,7 @@ namespace WELVAVEX.Planillas
                 vSql.Where(new TField("A", "Empleado"), OperadoresFiltros.Distinto);
                 vSql.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(this.cols.Anno));
                 vSql.Where(new TField("A", "Mes"), OperadoresFiltros.Igual, new TValue(this.cols.Mes));
-                vSql.OrdenBy("", "NomCompleto", TipoOrden.Asc);
+                vSql.OrdenBy("", "NomCompleto", TipoOrden.ASC);
                 if (vSql.Open())
                 {
                     if (vSql.RowCount > 0)

@@ -37,13 +37,13 @@ namespace WELVAVEX.Planillas
                 var sql = new TUpdate(_Transaccion.Conexion);
                 sql.Table = ("PL_ProvEmpleado");
                 sql.SetValue("Monto", new TValue(Cols.Monto));
-                sql.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                sql.Where(new TField("Provision"), OperadoresFiltros.igual, new TValue(Cols.Provision));
-                sql.Where(new TField("TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                sql.Where(new TField("NumNomina"), OperadoresFiltros.igual, new TValue(Cols.NumNomina));
-                sql.Where(new TField("Mes"), OperadoresFiltros.igual, new TValue(Cols.Mes));
-                sql.Where(new TField("Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
+                sql.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                sql.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                sql.Where(new TField("Mes"), OperadoresFiltros.Igual, new TValue(Cols.Mes));
+                sql.Where(new TField("Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
                 // Execute reports failure by returning false instead of throwing. Its message is
                 // logged and copied to MsgError, and the method returns false.
                 if (!sql.Execute())
@@ -73,13 +73,13 @@ namespace WELVAVEX.Planillas
                 var resultado = true;
                 var sql = new TDelete(_Transaccion.Conexion);
                 sql.Table = ("PL_ProvEmpleado");
-                sql.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                sql.Where(new TField("Provision"), OperadoresFiltros.igual, new TValue(Cols.Provision));
-                sql.Where(new TField("TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                sql.Where(new TField("NumNomina"), OperadoresFiltros.igual, new TValue(Cols.NumNomina));
-                sql.Where(new TField("Mes"), OperadoresFiltros.igual, new TValue(Cols.Mes));
-                sql.Where(new TField("Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
+                sql.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                sql.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                sql.Where(new TField("Mes"), OperadoresFiltros.Igual, new TValue(Cols.Mes));
+                sql.Where(new TField("Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
                 if (!sql.Execute())
                 {
                     Metodos.Save_Msg(this, sql.MSG_Error, "Eliminar");
@@ -116,13 +116,13 @@ namespace WELVAVEX.Planillas
                 sql.Selected(new TField("A", "Mes"));
                 sql.Selected(new TField("A", "Ano"));
                 sql.From(new TFrom("PL_ProvEmpleado", "A", true));
-                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("A", "Empleado"), OperadoresFiltros.igual, new TValue(Cols.Empleado));
-                sql.Where(new TField("A", "Provision"), OperadoresFiltros.igual, new TValue(Cols.Provision));
-                sql.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(Cols.TipoPlanilla));
-                sql.Where(new TField("A", "NumNomina"), OperadoresFiltros.igual, new TValue(Cols.NumNomina));
-                sql.Where(new TField("A", "Mes"), OperadoresFiltros.igual, new TValue(Cols.Mes));
-                sql.Where(new TField("A", "Ano"), OperadoresFiltros.igual, new TValue(Cols.Ano));
+                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("A", "Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
+                sql.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                sql.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                sql.Where(new TField("A", "Mes"), OperadoresFiltros.Igual, new TValue(Cols.Mes));
+                sql.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(Cols.Ano));
                 if (sql.Open())
                 {
                     // Zero rows counts as a failure here: a fixed not-found message is logged and
@@ -216,23 +216,23 @@ namespace WELVAVEX.Planillas
                 sql.From(new TFrom("PL_ProvEmpleado", "A", true));
                 if (pParam.Empresa > 0)
                 {
-                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(pParam.Empresa));
+                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros.igual, new TValue(pParam.Empleado));
+                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.Provision > 0)
                 {
-                    sql.Where(new TField("A", "Provision"), OperadoresFiltros.igual, new TValue(pParam.Provision));
+                    sql.Where(new TField("A", "Provision"), OperadoresFiltros.Igual, new TValue(pParam.Provision));
                 }
                 if (pParam.TipoPlanilla > 0)
                 {
-                    sql.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.igual, new TValue(pParam.TipoPlanilla));
+                    sql.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
                 if (pParam.NumNomina > 0)
                 {
-                    sql.Where(new TField("A", "NumNomina"), OperadoresFiltros.igual, new TValue(pParam.NumNomina));
+                    sql.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(pParam.NumNomina));
                 }
                 if (sql.Open())
                 {

@@ -52,8 +52,8 @@ namespace WELVAVEX.Planillas
                 sql.SetValue("Centro_Costo3", new TValue(Cols.Centro_Costo3));
                 sql.SetValue("Centro_Costo4", new TValue(Cols.Centro_Costo4));
                 sql.SetValue("Centro_Costo5", new TValue(Cols.Centro_Costo5));
-                sql.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("id"), OperadoresFiltros.igual, new TValue(Cols.id));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 if (!sql.Execute())
                 {
                     Metodos.Save_Msg(this, sql.MSG_Error, "Modificar");
@@ -77,8 +77,8 @@ namespace WELVAVEX.Planillas
                 var resultado = true;
                 var sql = new TDelete(_Transaccion.Conexion);
                 sql.Table = ("PL_Provisiones");
-                sql.Where(new TField("Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("id"), OperadoresFiltros.igual, new TValue(Cols.id));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 if (!sql.Execute())
                 {
                     Metodos.Save_Msg(this, sql.MSG_Error, "Eliminar");
@@ -124,8 +124,8 @@ namespace WELVAVEX.Planillas
                 sql.Selected(new TField("A", "Centro_Costo4"));
                 sql.Selected(new TField("A", "Centro_Costo5"));
                 sql.From(new TFrom("PL_Provisiones", "A", true));
-                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(Cols.Empresa));
-                sql.Where(new TField("A", "id"), OperadoresFiltros.igual, new TValue(Cols.id));
+                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 if (sql.Open())
                 {
                     if (sql.RowCount > 0)
@@ -239,20 +239,20 @@ namespace WELVAVEX.Planillas
                 sql.From(new TFrom("PL_Provisiones", "A", true));
                 if (pParam.Empresa > 0)
                 {
-                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.igual, new TValue(pParam.Empresa));
+                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Id > 0)
                 {
-                    sql.Where(new TField("A", "id"), OperadoresFiltros.igual, new TValue(pParam.Id));
+                    sql.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 // Descripcion is matched by equality, not as a partial match.
                 if (pParam.Descripcion != null && pParam.Descripcion != "")
                 {
-                    sql.Where(new TField("A", "Descripcion"), OperadoresFiltros.igual, new TValue(pParam.Descripcion));
+                    sql.Where(new TField("A", "Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
                 }
                 if (pParam.Aplica != null && pParam.Aplica != "")
                 {
-                    sql.Where(new TField("A", "Aplica"), OperadoresFiltros.igual, new TValue(pParam.Aplica));
+                    sql.Where(new TField("A", "Aplica"), OperadoresFiltros.Igual, new TValue(pParam.Aplica));
                 }
                 // Rows come back ordered by Descripcion in ascending order, so ColsList follows
                 // that order.

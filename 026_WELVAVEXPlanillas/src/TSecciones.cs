@@ -251,7 +251,7 @@ namespace WELVAVEX.Planillas
                 }
 
 
-                s.OrdenBy("A", "Descripcion", TipoOrden.Asc);
+                s.OrdenBy("A", "Descripcion", TipoOrden.ASC);
 
                 if (s.Open())
                 {

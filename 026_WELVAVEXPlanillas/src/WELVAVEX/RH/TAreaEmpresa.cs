@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Data;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Mensajes;
-using WELVAVEX.Utilitarios;
 
 namespace WELVAVEX.RH
 {
