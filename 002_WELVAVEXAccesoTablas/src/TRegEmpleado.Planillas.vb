@@ -132,7 +132,5 @@ Namespace WELVAVEX.AccesoTablas
         Public Property telefono3 As String = ""
         Public Property telefono4 As String = ""
         Public Property tipocedula As Integer
-    ' Members part 011 (TEmpleado) reads and writes.
-    Public Property Registro_Huella_Obligatorio As Boolean
     End Class
 End Namespace

@@ -58,5 +58,7 @@ Namespace WELVAVEX.AccesoTablas
 
         End Sub
 
+    ' Members part 011 (TEmpleado) reads and writes.
+    Public Property Registro_Huella_Obligatorio As Boolean
     End Class
 End Namespace

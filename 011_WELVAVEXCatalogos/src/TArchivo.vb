@@ -10,6 +10,8 @@ Public Class TArchivo
     Inherits TManagerTable
 
     Private _Cols As TRegArchivo
+    ''' <summary>The source name this class's messages are logged under.</summary>
+    Private ReadOnly TagName As String = "TArchivo"
 
     Public Sub New(ByVal pConexion As Acceso_Generico)
         MyBase.New(pConexion)

@@ -1,20 +1,12 @@
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports ld.parametros
+Imports Welvavex.Parametros
 Imports WELVAVEX.MENSAJES.Metodos
 Partial Public Class TArticulo
     Inherits TManagerTable
 
 
-    Public Shadows Property Col() As TRegArticulo
-        Get
-            Return _Cols
-        End Get
-        Set(ByVal Value As TRegArticulo)
-            _Cols = Value
-        End Set
-    End Property
-
+    ' Col is declared once, in TArticulo.vb.
     Public Function ModificarHijo() As Boolean
         Try
             _Transaccion.BeginTransaction()

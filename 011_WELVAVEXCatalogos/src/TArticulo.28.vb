@@ -133,8 +133,8 @@ Partial Public Class TArticulo
                         mUpdate.From("Articulo_x_Proveedor", "A")
                         mUpdate.From(mQUeryProveedores, "B")
 
-                        mUpdate.Where("A", "Emp_Id", , "B", "Emp_Id")
-                        mUpdate.Where("A", "Prov_Id", , "B", "Prov_Id")
+                        mUpdate.Where(New TField("A", "Emp_Id"), New TField("B", "Emp_Id"))
+                        mUpdate.Where(New TField("A", "Prov_Id"), New TField("B", "Prov_Id"))
                         mUpdate.Where("A", "Articulo_Id", , _Cols.Articulo_Id)
 
                         If Not mUpdate.Execute Then
@@ -150,8 +150,8 @@ Partial Public Class TArticulo
                         mUpdate.From("Articulo_x_Proveedor_Agencia", "A")
                         mUpdate.From(mQUeryProveedores, "B")
 
-                        mUpdate.Where("A", "Emp_Id", , "B", "Emp_Id")
-                        mUpdate.Where("A", "Prov_Id", , "B", "Prov_Id")
+                        mUpdate.Where(New TField("A", "Emp_Id"), New TField("B", "Emp_Id"))
+                        mUpdate.Where(New TField("A", "Prov_Id"), New TField("B", "Prov_Id"))
                         mUpdate.Where("A", "Articulo_Id", , _Cols.Articulo_Id)
 
                         If Not mUpdate.Execute Then

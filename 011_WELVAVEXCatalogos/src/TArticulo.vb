@@ -433,7 +433,7 @@ Partial Public Class TArticulo
 
             ' Each deleted table is recorded in TBitTablaBorrar with the article's Consecutivo,
             ' inside the same transaction as the delete.
-            Dim pTablaBorrar As New WELVAVEX.AccesoTablas.TBitTablaBorrar(_Transaccion.Conexion)
+            Dim pTablaBorrar As New TBitTablaBorrar(_Transaccion.Conexion)
             pTablaBorrar.Col.Tabla_Nombre = "Articulo"
             pTablaBorrar.Col.Consecutivo = _Cols.Consecutivo
 
@@ -453,7 +453,7 @@ Partial Public Class TArticulo
                 Throw New Exception("El artículo no puede ser eliminado debido a que está relacionado o cuenta con transacciones enlazadas")
             End If
 
-            Dim pTablaBorrarC As New WELVAVEX.AccesoTablas.TBitTablaBorrar(_Transaccion.Conexion)
+            Dim pTablaBorrarC As New TBitTablaBorrar(_Transaccion.Conexion)
             pTablaBorrarC.Col.Tabla_Nombre = "Articulo_Equivalente"
             pTablaBorrarC.Col.Consecutivo = _Cols.Consecutivo
 
@@ -474,7 +474,7 @@ Partial Public Class TArticulo
                 Throw New Exception("El artículo no puede ser eliminado debido a que está relacionado o cuenta con transacciones enlazadas")
             End If
 
-            Dim pTablaBorrarA As New WELVAVEX.AccesoTablas.TBitTablaBorrar(_Transaccion.Conexion)
+            Dim pTablaBorrarA As New TBitTablaBorrar(_Transaccion.Conexion)
             pTablaBorrarA.Col.Tabla_Nombre = "Articulo"
             pTablaBorrarA.Col.Consecutivo = _Cols.Consecutivo
 

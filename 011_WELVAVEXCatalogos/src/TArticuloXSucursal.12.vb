@@ -300,3 +300,14 @@ Partial Public Class TArticuloXSucursal
 
 
 End Class
+
+''' <summary>
+''' The values of TRegParamGenerales.SubNivelesCategoria: how many category levels are in use,
+''' counting Categoria itself (2 = down to SubCategoria, 5 = down to SubCategoria4).
+''' </summary>
+Public Enum EnumSubCategoria
+    Hasta_SC1 = 2
+    Hasta_SC2 = 3
+    Hasta_SC3 = 4
+    Hasta_SC4 = 5
+End Enum

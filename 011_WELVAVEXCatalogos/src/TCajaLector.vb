@@ -1,7 +1,7 @@
 Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES
-Imports LD.BITACORASQL
+Imports WELVAVEX.MENSAJES
+Imports WELVAVEX.BITACORASQL
 
 
 Public Class TCajaLector

@@ -1,6 +1,6 @@
 Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
-Imports ld.parametros
+Imports Welvavex.Parametros
 
 Partial Public Class TCargaXTabla
     Inherits TManagerTable

@@ -85,7 +85,7 @@ Public Class TCliente
                 ' interface type draws no counter here, so Cliente_Id keeps the value already in
                 ' _Cols.
                 Select Case _ParamGeneral.Param.Interfaz_Financiera
-                    Case TTipoInterfaz.None
+                    Case TTipoInterfaz.Ninguna
                         Dim _TranCXC As New WELVAVEX.AccesoDatos.TTransaction(WELVAVEX.AccesoDatos.GalvoVel.CuentasXCobrar.ToString)
                         Dim _CXCCliente As New WELVAVEX.CuentasXCobrar.TCXCCliente(_Transaccion.Conexion, _TranCXC)
                         _Cols.Cliente_Id = _CXCCliente.Contador_Cadena_Sig(_Cols.Cadena_Id, ClienteLlaveCXC, _TranCXC)

@@ -10,6 +10,8 @@ Public Class TConsultaStatus
     Inherits TManagerTable
 
     Private _Cols As TRegPedido_Web_Estatus
+    ''' <summary>The source name this class's messages are logged under.</summary>
+    Private ReadOnly TagName As String = "TConsultaStatus"
 
     Public Sub New(ByVal pConexion As Acceso_Generico)
         MyBase.New(pConexion)

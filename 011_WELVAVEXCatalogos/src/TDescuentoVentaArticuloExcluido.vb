@@ -10,6 +10,8 @@ Public Class TDescuentoVentaArticuloExcluido
     Inherits TManagerTable
 
     Private _Cols As New TRegDescuentoVentaArticuloExcluido
+    ''' <summary>The table this class writes, as the deletion log names it.</summary>
+    Private ReadOnly TableName As String = "Descuento_Venta_Articulo_Excluido"
 
     Public Sub New(ByVal pConexion As Acceso_Generico)
         MyBase.New(pConexion)

@@ -215,3 +215,11 @@ Public Class TIncidencia
     End Function
 
 End Class
+
+''' <summary>
+''' How a mark was validated (Inc_Tipo_Validacion): NoCodificado, the unset 0, when it carries no
+''' fingerprint.
+''' </summary>
+Public Enum TipoValidacionMarca
+    NoCodificado = 0
+End Enum

@@ -1,6 +1,6 @@
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 ''' <summary>
 ''' Data access for the LDControlDBLocal table of versioned SQL scripts. Every operation returns

@@ -193,16 +193,16 @@ Public Class TObservacionGrupoEncabezado
             Query.Selected(New TField("A", "Grupo_Observ_Nombre", "Nombre"))
 
             Query.From(New TFrom("Observacion_Grupo_Encabezado", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), , New TValue(Param.Empresa()))
+            Query.Where(New TField("A", "Emp_Id"), , New TValue(Param.Empresa))
 
             ' Any other filter type adds no condition and lists every group of the company.
-            If (Param.TipoFiltro() = TParam.Nombre) Then
+            If (Param.TipoFiltro = TParam.Nombre) Then
 
-                Query.Where(New TField("A", "Grupo_Observ_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre()))
+                Query.Where(New TField("A", "Grupo_Observ_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
 
-            ElseIf (Param.TipoFiltro() = TParam.Id) Then
+            ElseIf (Param.TipoFiltro = TParam.Id) Then
 
-                Query.Where(New TField("A", "Grupo_Observ_Id"), , New TValue(Param.Id()))
+                Query.Where(New TField("A", "Grupo_Observ_Id"), , New TValue(Param.Id))
 
             End If
 

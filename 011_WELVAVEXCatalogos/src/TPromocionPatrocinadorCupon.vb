@@ -473,10 +473,10 @@ Public Class TPromocionPatrocinadorCupon
         Dim ClsImagenesxPromocion As New List(Of TRegImagenxPromocion)
 
         Try
-            Dim ClsJoinPromocionxSucursal = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon_Sucursal", Alias_Tabla:="PPCS", Ejecuta_Join:=True)
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinImagenxPromocion = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon_Formato", Alias_Tabla:="PPCF", Ejecuta_Join:=True)
+            Dim ClsJoinImagenxPromocion = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Formato", "PPCF")
             ClsJoinImagenxPromocion.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCF", "Promocion_Patrocinador_Cupon_Id"))
 
             Dim ClsPromociones As New TQuery(_Transaccion.Conexion)
@@ -566,37 +566,37 @@ Public Class TPromocionPatrocinadorCupon
             ' False.
             Dim PromocionId = CInt(pCupon.Split(CChar("-")).GetValue(0).ToString().TrimStart("0"c))
 
-            Dim ClsJoinFacturaDetallexPromocionPatrocinador = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon", Alias_Tabla:="PPC", Ejecuta_Join:=True)
+            Dim ClsJoinFacturaDetallexPromocionPatrocinador = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon", "PPC")
             ClsJoinFacturaDetallexPromocionPatrocinador.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPC", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinPromocionxSucursal = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon_Sucursal", Alias_Tabla:="PPCS", Ejecuta_Join:=True)
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
             ' The coupon's own branch must still be assigned to the promotion. Otherwise the
             ' lookup returns no rows.
             ClsJoinPromocionxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("PPCS", "Suc_Id"))
 
             ' Each redeemable article of the promotion gives its own result row.
-            Dim ClsJoinPromocionxArticulo = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon_Articulo_Canje", Alias_Tabla:="PPCAC", Ejecuta_Join:=True)
+            Dim ClsJoinPromocionxArticulo = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Articulo_Canje", "PPCAC")
             ClsJoinPromocionxArticulo.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCAC", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinArticulos = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Articulo", Alias_Tabla:="A", Ejecuta_Join:=True)
+            Dim ClsJoinArticulos = New TJoin(TTipoJoin.innerJoin, "Articulo", "A")
             ClsJoinArticulos.Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             ClsJoinArticulos.Where(New TField("PPCAC", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_Id"))
 
             ' The article must also have a row for the coupon's branch. That row is where the
             ' price column is read from.
-            Dim ClsJoinArticulosxSucursal = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Articulo_x_Sucursal", Alias_Tabla:="AxS", Ejecuta_Join:=True)
+            Dim ClsJoinArticulosxSucursal = New TJoin(TTipoJoin.innerJoin, "Articulo_x_Sucursal", "AxS")
             ClsJoinArticulosxSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("AxS", "Emp_Id"))
             ClsJoinArticulosxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("AxS", "Suc_Id"))
             ClsJoinArticulosxSucursal.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("AxS", "Articulo_Id"))
 
             ' The tax joins are left joins, so an article with no taxes still returns a row, with
             ' Impuesto equal to 0.
-            Dim ClsJoinImpuestosxArticulo = New TJoin(Tipo:=TTipoJoin.leftJoin, Tabla:="Impuesto_Articulo", Alias_Tabla:="IA", Ejecuta_Join:=True)
+            Dim ClsJoinImpuestosxArticulo = New TJoin(TTipoJoin.leftJoin, "Impuesto_Articulo", "IA")
             ClsJoinImpuestosxArticulo.Where(New TField("AxS", "Emp_Id"), OperadoresFiltros.igual, New TField("IA", "Emp_Id"))
             ClsJoinImpuestosxArticulo.Where(New TField("AxS", "Articulo_Id"), OperadoresFiltros.igual, New TField("IA", "Articulo_Id"))
 
-            Dim ClsJoinImpuestosxSucursal = New TJoin(Tipo:=TTipoJoin.leftJoin, Tabla:="Impuesto_Sucursal", Alias_Tabla:="ISU", Ejecuta_Join:=True)
+            Dim ClsJoinImpuestosxSucursal = New TJoin(TTipoJoin.leftJoin, "Impuesto_Sucursal", "ISU")
             ClsJoinImpuestosxSucursal.Where(New TField("IA", "Emp_Id"), OperadoresFiltros.igual, New TField("ISU", "Emp_Id"))
             ClsJoinImpuestosxSucursal.Where(New TField("IA", "Impuesto_Id"), OperadoresFiltros.igual, New TField("ISU", "Impuesto_Id"))
             ClsJoinImpuestosxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("ISU", "Suc_Id"))
@@ -604,14 +604,14 @@ Public Class TPromocionPatrocinadorCupon
             ' therefore count as no tax rather than removing the row.
             ClsJoinImpuestosxSucursal.Where(New TField("ISU", "Impuesto_Aplica_Venta"), OperadoresFiltros.igual, New TValue(1))
 
-            Dim ClsJoinImpuestosxClienteExento = New TJoin(Tipo:=TTipoJoin.leftJoin, Tabla:="Impuesto_Exento_Cliente", Alias_Tabla:="IEC", Ejecuta_Join:=True)
+            Dim ClsJoinImpuestosxClienteExento = New TJoin(TTipoJoin.leftJoin, "Impuesto_Exento_Cliente", "IEC")
             ClsJoinImpuestosxClienteExento.Where(New TField("ISU", "Emp_Id"), OperadoresFiltros.igual, New TField("IEC", "Emp_Id"))
             ' The client filter sits in the join condition, not in WHERE. Moving it to WHERE would
             ' drop every row where the client has no exemption.
             ClsJoinImpuestosxClienteExento.Where(New TField("IEC", "Cliente_ID"), OperadoresFiltros.igual, New TValue(pCliente_Id))
             ClsJoinImpuestosxClienteExento.Where(New TField("ISU", "Impuesto_Id"), OperadoresFiltros.igual, New TField("IEC", "Impuesto_Id"))
 
-            Dim ClsJoinImpuestosxTipoClienteExento = New TJoin(Tipo:=TTipoJoin.leftJoin, Tabla:="Impuesto_Exento_Tipo_Cliente", Alias_Tabla:="IETC", Ejecuta_Join:=True)
+            Dim ClsJoinImpuestosxTipoClienteExento = New TJoin(TTipoJoin.leftJoin, "Impuesto_Exento_Tipo_Cliente", "IETC")
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("ISU", "Emp_Id"), OperadoresFiltros.igual, New TField("IETC", "Emp_Id"))
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("IETC", "Tipo_ID"), OperadoresFiltros.igual, New TValue(pTipoCliente_Id))
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("ISU", "Impuesto_Id"), OperadoresFiltros.igual, New TField("IETC", "Impuesto_Id"))
@@ -765,7 +765,7 @@ Public Class TPromocionPatrocinadorCupon
 
         Try
 
-            Dim ClsJoinPromocionxSucursal = New TJoin(Tipo:=TTipoJoin.innerJoin, Tabla:="Promocion_Patrocinador_Cupon_Sucursal", Alias_Tabla:="PPCS", Ejecuta_Join:=True)
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
 
             Dim ClsPromociones As New TQuery(_Transaccion.Conexion)

@@ -33,6 +33,19 @@ Public Class TPromocionVolumenRango
         End Set
     End Property
 
+    ''' <summary>The condition that names the range being inserted, as the SQL log keeps it.</summary>
+    Private Function Condicion_Insertar() As String
+        Return "Emp_Id = " & _Cols.Emp_Id & " AND Promocion_Id = " & _Cols.Promocion_Id & " AND Rango_Id = " & _Cols.Rango_Id
+    End Function
+
+    ''' <summary>Writes pSql to the SQL log under this table and the range's company; raises when it fails.</summary>
+    Private Sub Bitacora_sql(ByVal pSql As String)
+        _Bitacora = New TBitacoraSQL()
+        _Bitacora.Concepto = Me.GetType().Name
+        _Bitacora.Add("Promocion_Volumen_Rango", pSql, _Cols.Emp_Id)
+        If Not _Bitacora.Guardar() Then Throw New Exception(_Bitacora.MSG_Error)
+    End Sub
+
     '----------------------------Functions Update, Insert, Updated
     Public Overrides Function Insert() As Boolean
         Try

@@ -688,3 +688,11 @@ Public Class TProveedor
     End Function
 
 End Class
+
+''' <summary>
+''' ParamFilter.TipoElemento in the supplier lists: the Prov_Extranjero value to keep, or TODOS
+''' (the default) for every supplier.
+''' </summary>
+Public Enum TTipoElemento
+    TODOS = 0
+End Enum

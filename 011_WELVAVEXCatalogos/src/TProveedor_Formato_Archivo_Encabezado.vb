@@ -1,7 +1,7 @@
 Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES.Metodos
-Imports LD.BITACORASQL.Metodos
+Imports WELVAVEX.MENSAJES.Metodos
+Imports WELVAVEX.BITACORASQL.Metodos
 
 ''' <summary>
 ''' Keeps one supplier file layout per company and layout id. The header values live in Col, and the

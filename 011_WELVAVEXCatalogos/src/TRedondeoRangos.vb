@@ -173,7 +173,7 @@ Public Class TRedondeoRangos
             Dim Tipo As New TCase(New TField("A", "Redondeo_Limite"), New TValue("Superior"), "Límite")
             Tipo.AddWhen(New TValue(1), New TValue("Inferior"))
             ' No default label is passed, so a Nivel outside 1 to -7 has no mapped name.
-            Dim Nivel As New TCase(New TField("A", "Redondeo_Nivel"), , "Nivel")
+            Dim Nivel As New TCase(New TField("A", "Redondeo_Nivel"), Nothing, "Nivel")
             Nivel.AddWhen(New TValue(1), New TValue("Centesimas"))
             Nivel.AddWhen(New TValue(0), New TValue("Decimas"))
             Nivel.AddWhen(New TValue(-1), New TValue("Unidades"))
@@ -227,7 +227,7 @@ Public Class TRedondeoRangos
 
             Dim Tipo As New TCase(New TField("A", "Redondeo_Limite"), New TValue("Superior"), "Límite")
             Tipo.AddWhen(New TValue(1), New TValue("Inferior"))
-            Dim Nivel As New TCase(New TField("A", "Redondeo_Nivel"), , "Nivel")
+            Dim Nivel As New TCase(New TField("A", "Redondeo_Nivel"), Nothing, "Nivel")
             Nivel.AddWhen(New TValue(1), New TValue("Centesimas"))
             Nivel.AddWhen(New TValue(0), New TValue("Decimas"))
             Nivel.AddWhen(New TValue(-1), New TValue("Unidades"))

@@ -1,4 +1,4 @@
-Imports ld.AccesoDatos
+Imports WELVAVEX.AccesoDatos
 ''' <summary>
 ''' Manages rows of SubCategoria_Articulo, the first subcategory level, keyed by Emp_Id,
 ''' Categoria_Id and SubCategoria_Id. The ListKeySubCategoria2-4 and ListaSubCategoria2-4 methods

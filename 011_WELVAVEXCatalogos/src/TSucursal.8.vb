@@ -7,6 +7,19 @@ Imports WELVAVEX.MENSAJES
 Partial Public Class TSucursal
     Inherits TManagerTable
 
+    ''' <summary>
+    ''' Table and column names the transfer queries below use.
+    ''' </summary>
+    Private Const _Tabla As String = "Sucursal"
+    Private Class _Fields
+        Public Const Emp_Id As String = "Emp_Id"
+        Public Const Suc_Id As String = "Suc_Id"
+        Public Const Suc_Nombre As String = "Suc_Nombre"
+        Public Const Suc_Tipo As String = "Suc_Tipo"
+        Public Const Suc_Activo As String = "Suc_Activo"
+        Public Const Cadena_Id As String = "Cadena_Id"
+    End Class
+
     Public Function List_ALL(ByVal Param As ParamFilter) As List(Of TRegSucursal)
         Try
             Dim Lista As List(Of TRegSucursal) = Nothing

@@ -1,5 +1,6 @@
 Imports WELVAVEX.AccesoTablas, WELVAVEX.AccesoDatos, WELVAVEX.Seguridad, WELVAVEX.Torverix
 Imports WELVAVEX.CuentasXCobrar, WELVAVEX.Schema, WELVAVEX.MENSAJES
+Imports WELVAVEX.AccesoDatos.OperadoresFiltros
 
 ''' <summary>
 ''' Data access for workshop repairs. Each repair is keyed by Emp_Id, Taller_Id and Reparacion_Id

@@ -621,3 +621,10 @@ Public Class TUnidad
     End Function
 
 End Class
+
+''' <summary>
+''' ParamFilter.Tipo_Unidad in the unit lists: Todas (UM_Indefinido, the default) lists every type.
+''' </summary>
+Public Enum TParam_Unidades_de_Medida
+    Todas = TTipo_Unidad_Medida.UM_Indefinido
+End Enum

@@ -1,6 +1,6 @@
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES.Metodos
+Imports WELVAVEX.MENSAJES.Metodos
 
 Public Class TColaEnviaCorreo
     Inherits TManagerTable

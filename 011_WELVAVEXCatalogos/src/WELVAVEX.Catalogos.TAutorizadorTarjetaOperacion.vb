@@ -1,5 +1,6 @@
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoDatos.OperadoresFiltros
 Imports WELVAVEX.MENSAJES
 Imports Welvavex.Parametros
 
