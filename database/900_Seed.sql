@@ -2,10 +2,10 @@
 -- Parametro_Seguridad row, module 1 and a schedule that covers every day and hour.
 -- Licence checks stay in force: no LDLIC_Licencia row and no Lic_* rows.
 --
--- Usuario_Password of user 1 is a placeholder. The program stores EncriptarAES(password)
--- (004 TSegUsuario.16.vb, TSegUsuario.EncriptarAES, used by Insertar_Usuario and by
--- VerificarClave when Usuario_Password_AES = 1). To be replaced, before use, by the value that
--- function of the built assembly returns for the password 'Welvavex1'.
+-- Usuario_Password of user 1 is what the program stores for the password 'Welvavex1':
+-- EncriptarAES(password) (004 TSegUsuario.16.vb, TSegUsuario.EncriptarAES, used by
+-- Insertar_Usuario and by VerificarClave when Usuario_Password_AES = 1), as the built assembly
+-- returns it.
 INSERT INTO Empresa (Emp_Id, Emp_Nombre) VALUES (1, 'Empresa 1')
 GO
 INSERT INTO Cadena (Emp_Id, Cadena_Id, Cadena_Nombre) VALUES (1, 1, 'Cadena 1')
@@ -32,7 +32,7 @@ INSERT INTO Seg_Usuario (Usuario_Id, Rol_Id, Usuario_Nombre, Usuario_Login, Usua
     Usuario_Muestra_Costos, Usuario_Intento, Usuario_Registro_Huella_Obligatorio, Usuario_Fec_Elimina_Huella,
     Usuario_Id_Crea, Usuario_Id_Actualiza, Usuario_Id_Inhabilita, Usuario_Id_Elimina,
     Usuario_Fec_Creacion, Usuario_Fec_Actualizacion, Usuario_Fec_Deshabilitado, Usuario_Fec_Eliminado, Usuario_Eliminado)
-VALUES (1, 1, 'Administrador', 'admin', 'PLACEHOLDER_EncriptarAES_Welvavex1', 1, 'admin@localhost',
+VALUES (1, 1, 'Administrador', 'admin', 'Z7ZL8XccE4tBOI70wXUVMA==', 1, 'admin@localhost',
     '2099-12-31', 0, 1, 0, 1,
     0, 0, 0, '1900-01-01',
     1, 0, 0, '1900-01-01',

@@ -239,6 +239,13 @@ Public Enum TParam
     ConFiltro = Nombre
     FullName = Nombre
     Recurso_Permitido = Recurso
+    ' Other names part 018 (Ecommerce) uses.
+    FilterName = Nombre
+    FilterCodigo = Codigo
+    PorDescripcion = Nombre
+    PorCodigo = Codigo
+    ' The text filter of part 021 (Tipo_Identificacion_FE).
+    [String] = Nombre
 End Enum
 
 

@@ -1156,6 +1156,9 @@ Public Class TRegEcoArticulo
         _OcultoSinExistencia = False
     End Sub
 
+    ' Members part 018 (TEcoArticulo) sets for a variation's attribute value.
+    Public Property Articulo_Atributo_Nombre As String
+    Public Property Articulo_Atributo_Valor_Nombre As String
 End Class
 
 ''' <summary>
@@ -1191,5 +1194,8 @@ Public Class TRegEcoArticuloActivo
     End Sub
 
 
+    ' Members part 018 (Verificar_Estado_Venta_Articulos) sets from the article and its branch row.
+    Public Property Articulo_Estado As String
+    Public Property AXS_Activo_Venta As Boolean
 End Class
 End Namespace

@@ -60,6 +60,15 @@ Public Enum TTipoDoc
     ReciboANCAJ = Recibo_Anulado
     Factura = Factura_Contado
     Credito_Venta = Factura_Credito
+    ' Names part 021 uses (a ticket cancelled by a return is the Devolucion document).
+    FacturaContado = Factura_Contado
+    FacturaCredito = Factura_Credito
+    NotaCredito = Nota_Credito
+    TiquetsCancelados = Devolucion
+    ' Names part 025 uses.
+    Contado = Factura_Contado
+    Venta_Contado = Factura_Contado
+    Credito = Factura_Credito
 End Enum
 
 Public Enum tipoFactura
@@ -111,6 +120,14 @@ Public Enum Tipo_Mov_Clasificacion
     Normal = 4
     Orden = 5
     Venta = 6
+    ' Other names the part 029 reports use: entries add to stock (0), exits and returns take from
+    ' it (1), transfers (2); Ninguno is the class that neither adds nor takes (3).
+    Tipo_Mov_Clasificacion_Entradas = Suma
+    Tipo_Mov_Clasificacion_Salidas = Resta
+    Tipo_Mov_Clasificacion_Traslados = Traslado
+    Egreso = Resta
+    Devolucion = Resta
+    Ninguno = Costo
 End Enum
 
 ''' <summary>
@@ -645,6 +662,22 @@ Public Enum TTipo_Operacion
     SoloCostoExistencias = 2
     SoloCostos = 3
     SoloRecepcionConCostos = 4
+    ' Names part 025 uses for the queue entries it writes: quantity-only movements, cost-only
+    ' adjustments, consignment returns, average-cost movements (cost and stock) and transfers
+    ' received with their cost.
+    Ajuste_Existencia = SoloExistencias
+    Ingreso = SoloExistencias
+    Egreso = SoloExistencias
+    Salida = SoloExistencias
+    Entrada = SoloExistencias
+    Nuevo = SoloExistencias
+    Inventario_Fisico = SoloExistencias
+    Ajuste_Costo = SoloCostos
+    Devolucion_Inventario = SoloConsignacion
+    Costo_Promedio = SoloCostoExistencias
+    Costo_Promedio_Sucursal = SoloCostoExistencias
+    Costo_Promedio_M = SoloCostoExistencias
+    Entrada_Costo = SoloRecepcionConCostos
 End Enum
 
 Public Enum TTipo_transito

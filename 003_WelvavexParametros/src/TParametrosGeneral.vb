@@ -125,6 +125,7 @@ Public Class TParametrosGeneral
     Const pg_Cliente_Padron As String = "Cliente_Padron"
 
     Const pg_Etq_FP_Otra As String = "Etq_FP_Otra"
+    Const pg_Utiliza_Marcas_Comerciales As String = "Utiliza_Marcas_Comerciales"
     ''' <summary>
     ''' The connection is wrapped in one TTransaction for the life of this instance. Load, Save and
     ''' the lookup all share that connection.
@@ -361,6 +362,7 @@ Public Class TParametrosGeneral
             Save(I1, pg_Transmitir_Conta_Auto, IIf(Param.Transmitir_Conta_Auto, Valor_Boolean_True, Valor_Boolean_False))
             Save(I1, pg_SubNiveles_Categoria, Param.SubNivelesCategoria)
             Save(I1, pg_Activar_Bitacora_OnLine, IIf(Param.Activar_Bitacora_OnLine, Valor_Boolean_True, Valor_Boolean_False))
+            Save(I1, pg_Utiliza_Marcas_Comerciales, IIf(Param.Utiliza_Marcas_Comerciales, Valor_Boolean_True, Valor_Boolean_False))
             Save(I1, pg_Ws_Timeout_Desconexion, Param.WS_Timeout_Desconexion)
             Save(I1, pg_Ws_Timeout_ImpulsoPV, Param.WS_Timeout_ImpulsoPV)
             Save(I1, pg_Visualiza_Dashboard, Param.VisualizaDashboard)
@@ -788,6 +790,8 @@ Public Class TParametrosGeneral
 
                             Case pg_Etq_FP_Otra
                                 _Param.Etq_FP_Otra = R("Parametro_Valor")
+                            Case pg_Utiliza_Marcas_Comerciales
+                                _Param.Utiliza_Marcas_Comerciales = IIf(R("Parametro_Valor") = Valor_Boolean_True, True, False)
 
                         End Select
                     Next
@@ -800,4 +804,27 @@ Public Class TParametrosGeneral
             _MsgError = e.Message
         End Try
     End Sub
+    ''' <summary>
+    ''' The stored text of one setting of Parametro_Generales, "" when it has no row. A failed read
+    ''' also gives "" and leaves the reason in MSG_Error.
+    ''' </summary>
+    Public Function ParametroValor(ByVal pNombre As String) As String
+        Dim ParamValor As String = ""
+        Dim Q1 As New TQuery(_Transaccion.Conexion)
+
+        Q1.Selected(New TField("Parametro_Valor"))
+        Q1.From(New TFrom("Parametro_Generales", True))
+        Q1.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue(pNombre))
+
+        If Q1.Open Then
+            If Q1.RowCount > 0 Then
+                ParamValor = Q1.Data.Rows(0)("Parametro_Valor")
+            End If
+        Else
+            MENSAJES.Metodos.Save_Msg(Me, Q1.MSG_Error, "ParametroValor")
+            _MsgError = Q1.MSG_Error
+        End If
+
+        Return ParamValor
+    End Function
 End Class

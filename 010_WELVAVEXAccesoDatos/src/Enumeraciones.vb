@@ -106,6 +106,7 @@ Public Enum OperacionExp
     Mul = Mult
     Multicacion = Mult
     Multiplicacion = Mult
+    Multiplicación = Mult
     Multiplicar = Mult
     Multiplied = Mult
     opMultiplicacion = Mult
@@ -409,6 +410,7 @@ Public Enum OperadoresFiltros
     _en_lista_ = En
     _enConjunto = En
     _EsUnode = En
+    EsUnoDeLos = En
     _In = En
     _IN_ = En
     Alguno_de = En

@@ -86,5 +86,10 @@ Namespace Global.WELVAVEX.Mensajes
                 vComando.ExecuteNonQuery()
             End Using
         End Sub
+
+        ''' <summary>Logs the SQL text a report ran, under its report type (part 029 TReporteBase).</summary>
+        Public Sub Save_SQL(ByVal pSQL As String, ByVal pTipo As Object)
+            Trace.TraceInformation("SQL [{0}]: {1}", pTipo, pSQL)
+        End Sub
     End Module
 End Namespace

@@ -124,9 +124,10 @@ Public Class TJoin
     ''' <summary>
     ''' A left-out operator means Igual.
     ''' </summary>
-    Public Overridable Sub Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
+    Public Overridable Function Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing) As TJoin
         _Where.Add(New TWhere(Valor1, Comparacion, Valor2, Nothing))
-    End Sub
+        Return Me
+    End Function
     Public Overridable Sub Where(ByVal Valor1 As TExpSimples, ByVal Valor2 As TExpSimples)
         _Where.Add(New TWhere(Valor1, OperadoresFiltros.Igual, Valor2, Nothing))
     End Sub
@@ -170,9 +171,9 @@ Public Class TWhere
 
             ElseIf _Comparacion = OperadoresFiltros.Parecido Then
                 If BD = TipoBaseDatos.ORACLE Then
-                    a = " AND   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like '%" & _Valor2.Fx(BD).ToString.ToUpper & "%'"
+                    a = " AND   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like '%" & _Valor2.Fx(BD).Trim("'"c).ToUpper & "%'"
                 Else
-                    a = " AND   " & _Valor1.Fx(BD).ToString & "  Like '%" & _Valor2.Fx(BD) & "%'"
+                    a = " AND   " & _Valor1.Fx(BD).ToString & "  Like '%" & _Valor2.Fx(BD).Trim("'"c) & "%'"
                 End If
 
             ElseIf _Comparacion = OperadoresFiltros.En Then
@@ -264,9 +265,9 @@ Public Class TWhereOR
 
         ElseIf _Comparacion = OperadoresFiltros.Parecido Then
             If BD = TipoBaseDatos.ORACLE Then
-                a = " OR   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like '%" & _Valor2.Fx(BD).ToString.ToUpper & "%'"
+                a = " OR   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like '%" & _Valor2.Fx(BD).Trim("'"c).ToUpper & "%'"
             Else
-                a = " OR   " & _Valor1.Fx(BD).ToString & "  Like '%" & _Valor2.Fx(BD) & "%'"
+                a = " OR   " & _Valor1.Fx(BD).ToString & "  Like '%" & _Valor2.Fx(BD).Trim("'"c) & "%'"
             End If
 
         ElseIf _Comparacion = OperadoresFiltros.En Then

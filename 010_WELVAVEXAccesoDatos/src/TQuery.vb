@@ -40,9 +40,11 @@ Public Class TQuery : Inherits TStandarQuery
         _Ordenes.Clear()
         _Grupos_Manual.Clear()
     End Sub
-    Public Overridable Sub Selected(ByVal Valor As TExpresion)
+    ''' <summary>Gives back the query, so calls can be chained (part 029).</summary>
+    Public Overridable Function Selected(ByVal Valor As TExpresion) As TQuery
         _Select.Add(Valor)
-    End Sub
+        Return Me
+    End Function
     ''' <summary>A column named by text alone.</summary>
     Public Overridable Sub Selected(ByVal pCampo As String)
         _Select.Add(New TField(pCampo))
@@ -57,9 +59,10 @@ Public Class TQuery : Inherits TStandarQuery
     Public Overridable Overloads Sub OrdenBy(ByVal pAlias As String, ByVal pCampo As String, Optional ByVal pTipo As TipoOrden = TipoOrden.Ninguno)
         _Ordenes.Add(New TOrdenBy(New TField(pAlias, pCampo), pTipo))
     End Sub
-    Public Overridable Sub GroupBy(ByVal pAlias As String, ByVal pCampo As String)
+    Public Overridable Function GroupBy(ByVal pAlias As String, ByVal pCampo As String) As TQuery
         _Grupos_Manual.Add(New TGroupBy(New TField(pAlias, pCampo)))
-    End Sub
+        Return Me
+    End Function
     Public Overridable Overloads Sub OrdenBy(ByVal Exp As TExpSimples, Optional ByVal pTipo As TipoOrden = TipoOrden.Ninguno)
         _Ordenes.Add(New TOrdenBy(Exp, pTipo))
     End Sub
@@ -322,9 +325,11 @@ Public Class TStandarQuery : Inherits TSql
             Return OperadoresFiltros.Igual
         End Get
     End Property
-    Public Overridable Sub From(ByVal Table As TFrom)
+    ''' <summary>Gives back the query itself, so calls can be chained.</summary>
+    Public Overridable Function From(ByVal Table As TFrom) As Object
         _From.Add(Table)
-    End Sub
+        Return Me
+    End Function
     Public Overridable Sub From(ByVal pTable As String, ByVal pAlias As String)
         _From.Add(New TFrom(pTable, pAlias))
     End Sub
@@ -339,11 +344,12 @@ Public Class TStandarQuery : Inherits TSql
         _CrossApply.Add(Query)
     End Sub
     ''' <summary>
-    ''' A left-out operator means Igual.
+    ''' A left-out operator means Igual. Gives back the query itself, so calls can be chained.
     ''' </summary>
-    Public Overridable Overloads Sub Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
+    Public Overridable Overloads Function Where(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing) As Object
         _WhereAND.Add(New TWhere(Valor1, Comparacion, Valor2, Nothing))
-    End Sub
+        Return Me
+    End Function
     Public Overridable Overloads Sub Where(ByVal Valor1 As TExpSimples, ByVal Valor2 As TExpSimples)
         _WhereAND.Add(New TWhere(Valor1, OperadoresFiltros.Igual, Valor2, Nothing))
     End Sub

@@ -89,7 +89,7 @@ Partial Public Class TEcoArticulo
 
             If tQueryArt.Open Then
                 If tQueryArt.RowCount > 0 Then
-                    Return (From P As DataRow In tQueryArt.Data.Rows Select New TRegEcoArticulo With {.Emp_Id = _Cols.Emp_Id, .Articulo_Id = P.Item(0), .Imagen_Path = P.Item(1), .Articulo_Atributo_Id = P.Item(2), .Articulo_Atributo_Nombre = P.Item(3), .Articulo_Atributo_Valor_Nombre = P.Item(4)}).ToList
+                    Return (From P As DataRow In tQueryArt.Data.Rows Select New TRegEcoArticulo With {.Emp_Id = _Cols.Emp_Id, .Articulo_Id = P.Item(0), .Imagen = P.Item(1), .AtributoDetalleID = P.Item(2), .Articulo_Atributo_Nombre = P.Item(3), .Articulo_Atributo_Valor_Nombre = P.Item(4)}).ToList
                 End If
             End If
             Return New List(Of TRegEcoArticulo)
@@ -228,7 +228,7 @@ Partial Public Class TEcoArticulo
                 tQuery.Where(New TField("A", "id"), OperadoresFiltros.IGUAL, New TValue(1))
                 If tQuery.Open Then
                     If tQuery.RowCount > 0 Then
-                        Return (From p As DataRow In tQuery.Data.Rows Select New TRegEcoArticulo With {.Emp_Id = _Cols.Emp_Id, .Articulo_Id = p.Item(0), .Imagen_Path = p.Item(1), .Articulo_Atributo_Id = p.Item(2), .Articulo_Atributo_Nombre = p.Item(3), .Articulo_Atributo_Valor_Nombre = p.Item(4)}).ToList
+                        Return (From p As DataRow In tQuery.Data.Rows Select New TRegEcoArticulo With {.Emp_Id = _Cols.Emp_Id, .Articulo_Id = p.Item(0), .Imagen = p.Item(1), .AtributoDetalleID = p.Item(2), .Articulo_Atributo_Nombre = p.Item(3), .Articulo_Atributo_Valor_Nombre = p.Item(4)}).ToList
                     End If
                 End If
             End If

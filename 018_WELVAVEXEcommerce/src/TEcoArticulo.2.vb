@@ -5,15 +5,6 @@ Imports WELVAVEX.MENSAJES
 Partial Public Class TEcoArticulo
     Inherits TManagerTable
 
-    Property Col() As TRegEcoArticulo
-        Get
-            Return _Cols
-        End Get
-        Set(ByVal value As TRegEcoArticulo)
-            _Cols = value
-        End Set
-    End Property
-
     ''' <summary>
     ''' Consultar el Articulo ppor ID
     ''' </summary>    

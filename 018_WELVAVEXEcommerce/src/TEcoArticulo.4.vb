@@ -99,7 +99,7 @@ Partial Public Class TEcoArticulo
             ' OR OcultoSinExistencia = 0. Articles flagged to hide when out of stock appear only
             ' with stock, and all others appear regardless.
             qry2.WhereOR(vw21, vw22, True) '<----- necesito dos WHEREs iguales separados por AND
-            qry2.WhereOR(vw23)
+            qry2.WhereOR(vw23, Nothing, False)
 
             'principal con solo el padre...no se puede filtrar padre con existencia si es variable
             Dim qrymain As New TQuery(_Transaccion.Conexion)

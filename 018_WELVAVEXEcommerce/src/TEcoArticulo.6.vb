@@ -41,72 +41,72 @@ Partial Public Class TEcoArticulo
             _Lst = New List(Of WELVAVEX.AccesoTablas.TRegEcoArticulo)
 
             _Join_Imagenes = New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_Imagenes", "B", True)
-            _Join_Imagenes.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("B", "Emp_Id"))
-            _Join_Imagenes.Where(A:=New TField("A", "Articulo_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("B", "Articulo_Id"))
+            _Join_Imagenes.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
+            _Join_Imagenes.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
 
             ' Inner joins with department, category and subcategory drop any article missing one
             ' of them.
             _Join_Departamento = New TJoin(TTipoJoin.InnerJoin, "Eco_Departamento", "DE", True)
-            _Join_Departamento.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("DE", "Emp_Id"))
-            _Join_Departamento.Where(A:=New TField("A", "Depto_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("DE", "Depto_Id"))
+            _Join_Departamento.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("DE", "Emp_Id"))
+            _Join_Departamento.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("DE", "Depto_Id"))
 
             _Join_Categoria = New TJoin(TTipoJoin.InnerJoin, "Eco_Categoria_Articulo", "C", True)
-            _Join_Categoria.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("C", "Emp_Id"))
-            _Join_Categoria.Where(A:=New TField("A", "Categoria_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("C", "Categoria_Id"))
+            _Join_Categoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
+            _Join_Categoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("C", "Categoria_Id"))
 
 
             _Join_Subcategoria = New TJoin(TTipoJoin.InnerJoin, "Eco_SubCategoria_Articulo", "S", True)
-            _Join_Subcategoria.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("S", "Emp_Id"))
-            _Join_Subcategoria.Where(A:=New TField("A", "Categoria_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("S", "Categoria_Id"))
-            _Join_Subcategoria.Where(A:=New TField("A", "SubCategoria_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("S", "SubCategoria_Id"))
+            _Join_Subcategoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "Emp_Id"))
+            _Join_Subcategoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "Categoria_Id"))
+            _Join_Subcategoria.Where(New TField("A", "SubCategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "SubCategoria_Id"))
 
             ' Inner join, so articles with no row for the branch are left out. The branch filter
             ' and the branch price both come from this table.
             Dim _JoinEsPadre As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "D", True)
-            _JoinEsPadre.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("D", "Emp_Id"))
-            _JoinEsPadre.Where(A:=New TField("A", "Articulo_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField("D", "Articulo_Id"))
+            _JoinEsPadre.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
+            _JoinEsPadre.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("D", "Articulo_Id"))
 
             Dim _CaseEsPadre As TCase
-            _CaseEsPadre = New TCase(A:=New TField(""), B:=New TValue(0), _Alias:="EsPadre")
+            _CaseEsPadre = New TCase(New TField(""), New TValue(0), "EsPadre")
             ' EsPadre is 1 only when the article is its own Articulo_Variable_Conjunto; otherwise
             ' it is 0.
-            _CaseEsPadre.AddWhen(A:=New TField("A.Articulo_Id = A.Articulo_Variable_Conjunto"), B:=New TValue(1))
+            _CaseEsPadre.AddWhen(New TField("A.Articulo_Id = A.Articulo_Variable_Conjunto"), New TValue(1))
 
-            Dim _QTmp As New TQuery(Conexion:=_Transaccion.Conexion)
-            _QTmp.Selected(A:=New TField("A", "Articulo_Id"))
-            _QTmp.Selected(A:=New TField("A", "Articulo_Nombre"))
-            _QTmp.Selected(A:=New TField("A", "Articulo_Precio_Maximo"))
-            _QTmp.Selected(A:=New TField("D", "AxS_Precio1"))
-            _QTmp.Selected(A:=New TField("C", "Categoria_Id"))
+            Dim _QTmp As New TQuery(_Transaccion.Conexion)
+            _QTmp.Selected(New TField("A", "Articulo_Id"))
+            _QTmp.Selected(New TField("A", "Articulo_Nombre"))
+            _QTmp.Selected(New TField("A", "Articulo_Precio_Maximo"))
+            _QTmp.Selected(New TField("D", "AxS_Precio1"))
+            _QTmp.Selected(New TField("C", "Categoria_Id"))
             ' The label title is shown when not empty; otherwise the plain category name is used.
-            _QTmp.Selected(A:=New TField("", "CASE WHEN C.Categoria_Etiqueta_Titulo <> '' THEN C.Categoria_Etiqueta_Titulo ELSE C.Categoria_Nombre END", "Categoria_Nombre"))
-            _QTmp.Selected(A:=New TField("DE", "Depto_Id"))
-            _QTmp.Selected(A:=New TField("DE", "Depto_Nombre"))
-            _QTmp.Selected(A:=New TField("S", "SubCategoria_Id"))
-            _QTmp.Selected(A:=New TField("", "CASE WHEN S.SubCategoria_Etiqueta_Titulo <> '' THEN S.SubCategoria_Etiqueta_Titulo ELSE S.SubCategoria_Nombre END", "SubCategoria_Nombre"))
-            _QTmp.Selected(A:=_CaseEsPadre)
+            _QTmp.Selected(New TField("", "CASE WHEN C.Categoria_Etiqueta_Titulo <> '' THEN C.Categoria_Etiqueta_Titulo ELSE C.Categoria_Nombre END", "Categoria_Nombre"))
+            _QTmp.Selected(New TField("DE", "Depto_Id"))
+            _QTmp.Selected(New TField("DE", "Depto_Nombre"))
+            _QTmp.Selected(New TField("S", "SubCategoria_Id"))
+            _QTmp.Selected(New TField("", "CASE WHEN S.SubCategoria_Etiqueta_Titulo <> '' THEN S.SubCategoria_Etiqueta_Titulo ELSE S.SubCategoria_Nombre END", "SubCategoria_Nombre"))
+            _QTmp.Selected(_CaseEsPadre)
             ' Numbers each article's image rows so that the main image (highest Imagen_Principal)
             ' comes first as id 1. Because the image join is a left join, an article without
             ' images still gets one row, with id 1 and a null Imagen_Path.
-            _QTmp.Selected(A:=New TField("B", "Imagen_Path, row_number() over (partition by  A.Articulo_Id order by Imagen_Principal desc) id"))
-            _QTmp.From(A:=New TFrom(Tabla:="Eco_Articulo", _Alias:="A", SoloLectura:=True)) '--Tabla principal
-            _QTmp.From(A:=_Join_Imagenes) 'Join para obtener la imagen principal
-            _QTmp.From(A:=_Join_Categoria) ' Join para obtener la categoria
-            _QTmp.From(A:=_Join_Departamento) ' Join para obtener el departamento
-            _QTmp.From(A:=_Join_Subcategoria) 'Join para obtener la subcategoria del articulo
-            _QTmp.From(A:=_JoinEsPadre) ' Join con los datos del articulo por sucursal
+            _QTmp.Selected(New TField("B", "Imagen_Path, row_number() over (partition by  A.Articulo_Id order by Imagen_Principal desc) id"))
+            _QTmp.From(New TFrom("Eco_Articulo", "A", True)) '--Tabla principal
+            _QTmp.From(_Join_Imagenes) 'Join para obtener la imagen principal
+            _QTmp.From(_Join_Categoria) ' Join para obtener la categoria
+            _QTmp.From(_Join_Departamento) ' Join para obtener el departamento
+            _QTmp.From(_Join_Subcategoria) 'Join para obtener la subcategoria del articulo
+            _QTmp.From(_JoinEsPadre) ' Join con los datos del articulo por sucursal
 
-            _QTmp.Where(A:=New TField("A", "Emp_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue(_Cols.Emp_Id)) 'Filtro de empresa
-            _QTmp.Where(A:=New TField("D", "Suc_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TField(CStr(pSuc_Id)))
-            _QTmp.Where(A:=New TField("A", "Depto_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue(_Cols.Departamento_Id))
+            _QTmp.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id)) 'Filtro de empresa
+            _QTmp.Where(New TField("D", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField(CStr(pSuc_Id)))
+            _QTmp.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Departamento_Id))
             ' A Categoria_Id of zero or less means every category in the department.
-            If _Cols.Categoria_Id > 0 Then _QTmp.Where(A:=New TField("A", "Categoria_Id"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue(_Cols.Categoria_Id))
-            If Not String.IsNullOrEmpty(_Sql) Then _QTmp.Where(A:=New TField("CONCAT(A.Categoria_Id, '_', A.SubCategoria_Id)"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIn, B:=New TConjunto(_Sql))
-            _QTmp.Where(A:=New TField("A", "Articulo_Estado"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue("A"))
-            _QTmp.WhereOR(A:=New TField("Articulo_Visibilidad"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue("CB"))
-            _QTmp.WhereOR(A:=New TField("Articulo_Visibilidad"), Op:=WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, B:=New TValue("BU"))
+            If _Cols.Categoria_Id > 0 Then _QTmp.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Categoria_Id))
+            If Not String.IsNullOrEmpty(_Sql) Then _QTmp.Where(New TField("CONCAT(A.Categoria_Id, '_', A.SubCategoria_Id)"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIn, New TConjunto(_Sql))
+            _QTmp.Where(New TField("A", "Articulo_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("A"))
+            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("CB"))
+            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("BU"))
             ' Only articles enabled for sale in this branch.
-            _QTmp.Where(A:=New TField("D", "AxS_Activo_Venta"), Op:=OperadoresFiltros.opIgual, B:=New TValue(1))
+            _QTmp.Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros.opIgual, New TValue(1))
 
             Dim _Where_ArtOcultoSinExistencia As New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.opIgual, New TValue(1), Nothing)
             Dim _Where_ArtExistencia As New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros.opIgual, New TValue(1), Nothing)

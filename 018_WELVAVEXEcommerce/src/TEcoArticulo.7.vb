@@ -184,11 +184,11 @@ Partial Public Class TEcoArticulo
                     TItems = (From row In tsql.Data.Rows Select New TRegVariacionArticulo With {
                               .Atributo_Id = row("Atributo_Id"),
                               .Atributo_Nombre = row("Atributo_Nombre"),
-                              .AtributoDetalle_Nombre = row("AtributoDetalle_Nombre"),
+                              .Atributo_Detalle_Nombre = row("AtributoDetalle_Nombre"),
                               .Atributo_Detalle_Id = row("Atributo_Detalle_Id"),
                               .Base = row("Base"),
-                              .Articulo_Atributo_Detalle_Id = row("Articulo_Atributo_Detalle_Id"),
-                              .Representar_Imagen = row("Representar_Imagen")
+                              .ArtAttrDetId = row("Articulo_Atributo_Detalle_Id"),
+                              .RepresentaImagen = row("Representar_Imagen")
                     }).ToList
                     Return TItems
                 Else

@@ -189,7 +189,7 @@ Partial Public Class TEcoArticulo
                 ' stock. An Articulo_OcultoSinExistencia_Eco value other than 0 or 1 matches
                 ' neither branch.
                 .WhereOR(wWhereOculta, wWhereExistencia, True)
-                .WhereOR(wWhereNoVisibleSinExistencia)
+                .WhereOR(wWhereNoVisibleSinExistencia, Nothing, False)
 
             End With
 

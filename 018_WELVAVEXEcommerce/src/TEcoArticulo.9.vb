@@ -1,6 +1,6 @@
 Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 Partial Public Class TEcoArticulo
     Inherits TManagerTable

@@ -32,30 +32,30 @@ Public Class TEcoCategoriaArticulo
     Public Overrides Function Insert() As Boolean
         Try
 
-            Dim insert As New TInsert(_Transaccion.Conexion)
+            Dim SqlInsert As New TInsert(_Transaccion.Conexion)
             ' The new Id is written into Col before the insert, so the caller can read it
             ' afterwards. It is the highest Id for this company plus one, e.g. 7 becomes 8.
             _Cols.Categoria_Id = GetNext_Identity()
 
-            insert.Table = "Eco_Categoria_Articulo"
-            insert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
-            insert.Into("Categoria_Id", New TValue(_Cols.Categoria_Id))
-            insert.Into("Categoria_Nombre", New TValue(_Cols.Nombre))
-            insert.Into("Categoria_Estado", New TValue(_Cols.Estado))
-            insert.Into("Categoria_Etiqueta_Titulo", New TValue(_Cols.Etiqueta_Titulo))
-            insert.Into("Categoria_Meta_Descripcion", New TValue(_Cols.Meta_Descripcion))
-            insert.Into("Categoria_Imagen_Menu", New TValue(_Cols.Imagen_Menu))
-            insert.Into("Categoria_Imagen_Header", New TValue(_Cols.Imagen_Header))
+            SqlInsert.Table = "Eco_Categoria_Articulo"
+            SqlInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
+            SqlInsert.Into("Categoria_Id", New TValue(_Cols.Categoria_Id))
+            SqlInsert.Into("Categoria_Nombre", New TValue(_Cols.Nombre))
+            SqlInsert.Into("Categoria_Estado", New TValue(_Cols.Estado))
+            SqlInsert.Into("Categoria_Etiqueta_Titulo", New TValue(_Cols.Etiqueta_Titulo))
+            SqlInsert.Into("Categoria_Meta_Descripcion", New TValue(_Cols.Meta_Descripcion))
+            SqlInsert.Into("Categoria_Imagen_Menu", New TValue(_Cols.Imagen_Menu))
+            SqlInsert.Into("Categoria_Imagen_Header", New TValue(_Cols.Imagen_Header))
             ' The update stamp is local server time taken at the moment of the call, not a value
             ' held in Col.
-            insert.Into("Categoria_Fec_Actualizacion", New TValue(Now))
+            SqlInsert.Into("Categoria_Fec_Actualizacion", New TValue(Now))
 
 
-            If insert.Execute Then
+            If SqlInsert.Execute Then
                 Return True
             Else
-                Call Save_Msg(Me, insert.MSG_Error, "Insert")
-                _MsgError = insert.MSG_Error
+                Call Save_Msg(Me, SqlInsert.MSG_Error, "Insert")
+                _MsgError = SqlInsert.MSG_Error
                 Return False
             End If
 
@@ -72,25 +72,25 @@ Public Class TEcoCategoriaArticulo
     ''' </summary>
     Public Overrides Function Modify() As Boolean
         Try
-            Dim Modify As New TUpdate(_Transaccion.Conexion)
+            Dim SqlModify As New TUpdate(_Transaccion.Conexion)
 
-            Modify.Table = "Eco_Categoria_Articulo"
-            Modify.SetValue("Categoria_Nombre", New TValue(_Cols.Nombre))
-            Modify.SetValue("Categoria_Estado", New TValue(_Cols.Estado))
-            Modify.SetValue("Categoria_Etiqueta_Titulo", New TValue(_Cols.Etiqueta_Titulo))
-            Modify.SetValue("Categoria_Meta_Descripcion", New TValue(_Cols.Meta_Descripcion))
-            Modify.SetValue("Categoria_Imagen_Menu", New TValue(_Cols.Imagen_Menu))
-            Modify.SetValue("Categoria_Imagen_Header", New TValue(_Cols.Imagen_Header))
-            Modify.SetValue("Categoria_Fec_Actualizacion", New TValue(Now))
+            SqlModify.Table = "Eco_Categoria_Articulo"
+            SqlModify.SetValue("Categoria_Nombre", New TValue(_Cols.Nombre))
+            SqlModify.SetValue("Categoria_Estado", New TValue(_Cols.Estado))
+            SqlModify.SetValue("Categoria_Etiqueta_Titulo", New TValue(_Cols.Etiqueta_Titulo))
+            SqlModify.SetValue("Categoria_Meta_Descripcion", New TValue(_Cols.Meta_Descripcion))
+            SqlModify.SetValue("Categoria_Imagen_Menu", New TValue(_Cols.Imagen_Menu))
+            SqlModify.SetValue("Categoria_Imagen_Header", New TValue(_Cols.Imagen_Header))
+            SqlModify.SetValue("Categoria_Fec_Actualizacion", New TValue(Now))
 
-            Modify.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            Modify.Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+            SqlModify.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SqlModify.Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
-            If Modify.Execute Then
+            If SqlModify.Execute Then
                 Return True
             Else
-                Call Save_Msg(Me, Modify.MSG_Error, "Modify")
-                _MsgError = Modify.MSG_Error
+                Call Save_Msg(Me, SqlModify.MSG_Error, "Modify")
+                _MsgError = SqlModify.MSG_Error
                 Return False
             End If
 
@@ -106,18 +106,18 @@ Public Class TEcoCategoriaArticulo
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Try
-            Dim Remove As New TDelete(_Transaccion.Conexion)
+            Dim SqlRemove As New TDelete(_Transaccion.Conexion)
 
-            Remove.Table = "Eco_Categoria_Articulo"
+            SqlRemove.Table = "Eco_Categoria_Articulo"
 
-            Remove.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            Remove.Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+            SqlRemove.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SqlRemove.Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
-            If Remove.Execute Then
+            If SqlRemove.Execute Then
                 Return True
             Else
-                Call Save_Msg(Me, Remove.MSG_Error, "Remove")
-                _MsgError = Remove.MSG_Error
+                Call Save_Msg(Me, SqlRemove.MSG_Error, "Remove")
+                _MsgError = SqlRemove.MSG_Error
                 Return False
             End If
 
@@ -243,7 +243,7 @@ Public Class TEcoCategoriaArticulo
     ''' </summary>
     Public Function Lista() As List(Of TRegEcoCategoriaArticulo)
         Try
-            Dim lista As New List(Of TRegEcoCategoriaArticulo)
+            Dim ListaCategoria As New List(Of TRegEcoCategoriaArticulo)
             Dim query As New TQuery(_Transaccion.Conexion)
 
             query.Selected(New TField("A", "Categoria_Id", "Id"))
@@ -259,10 +259,10 @@ Public Class TEcoCategoriaArticulo
                     Dim reg As New TRegEcoCategoriaArticulo
                     reg.Categoria_Id = CInt(row.Item("Id"))
                     reg.Nombre = CStr(row.Item("Nombre"))
-                    lista.Add(reg)
+                    ListaCategoria.Add(reg)
                 Next
             Else
-                lista = Nothing
+                ListaCategoria = Nothing
             End If
             Return lista
         Catch ex As Exception

@@ -72,7 +72,7 @@ Public Class TEcoEsquemaSeccion
             If QLista.Open Then
                 If QLista.RowCount > 0 Then
                     Dim oLista As New List(Of TRegEcoEsquemaSeccion)
-                    oLista = (From Item As DataRow In QLista.Data Select
+                    oLista = (From Item As DataRow In QLista.Data.Rows Select
                                      New TRegEcoEsquemaSeccion With {.Id = CInt(Item.Item("Contenido_Orden_Id")),
                                                                     .Orden = CInt(Item.Item("Contenido_Orden_Orden")),
                                                                     .Nombre = CStr(Item.Item("Contenido_Orden_Nombre")),

@@ -90,12 +90,9 @@ Public Class TEcoGastoEnvioXArticulo
 
             ' Emp_id, Gasto_Id and Articulo_id together form the row key. Dropping one of these
             ' filters would update every matching link.
-            Upt.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-         (New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            Upt.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-            (New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
-            Upt.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-            (New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
+            Upt.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            Upt.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            Upt.Where(New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
             If Upt.Execute() Then
                 Return True
             Else
@@ -118,12 +115,9 @@ Public Class TEcoGastoEnvioXArticulo
         Try
             Dim del As New TDelete(_Transaccion.Conexion)
             del.Table = "Eco_Gasto_Envio_X_Articulo"
-            del.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-        (New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            del.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-        (New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
-            del.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-        (New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
+            del.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            del.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            del.Where(New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
             If del.Execute() Then
                 Return True
             Else
@@ -146,16 +140,14 @@ Public Class TEcoGastoEnvioXArticulo
     Public Overrides Function ListKey() As Boolean
         Try
             Dim qry As New TQuery(_Transaccion.Conexion)
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "GEXA_Monto"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "Articulo_id"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "GEXA_Monto"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Articulo_id"))
             qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Articulo", "A", True))
 
-            qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-             (New WELVAVEX.AccesoDatos.TField("Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-             (New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
 
             If qry.Open Then
                 If qry.RowCount > 0 Then
@@ -206,10 +198,8 @@ Public Class TEcoGastoEnvioXArticulo
         Try
             Dim del As New TDelete(_Transaccion.Conexion)
             del.Table = "Eco_Gasto_Envio_X_Articulo"
-            del.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-        (New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
-            del.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-        (New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pArticulo_Id))
+            del.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
+            del.Where(New WELVAVEX.AccesoDatos.TField("Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pArticulo_Id))
             If del.Execute() Then
                 Return True
             Else
@@ -235,20 +225,17 @@ Public Class TEcoGastoEnvioXArticulo
         Try
             Dim qry As New TQuery(_Transaccion.Conexion)
             Dim lst As New List(Of TRegEcoGastoEnvioXArticulo)
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id", "Gasto"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "GEXA_Monto", "Monto"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("A", "Articulo_id", "Articulo"))
-            qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("B", "Gasto_Nombre", "Nombre"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id", "Gasto"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "GEXA_Monto", "Monto"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Articulo_id", "Articulo"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TField("B", "Gasto_Nombre", "Nombre"))
             qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio", "B", True))
             qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Articulo", "A", True))
-            qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-            (New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
-            qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-            (New WELVAVEX.AccesoDatos.TField("A", "Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pArticulo_Id))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pArticulo_Id))
             ' This join condition keeps only links whose Gasto_Id exists in Eco_Gasto_Envio. Links
             ' to a missing rule are left out.
-            qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TField) _
-            (New WELVAVEX.AccesoDatos.TField("B", "Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("B", "Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"))
             If qry.Open Then
                 '// Obtiene el result set del sql
                 Dim dt As Data.DataTable = qry.Data
@@ -285,15 +272,14 @@ Public Class TEcoGastoEnvioXArticulo
             ' always a point in the SQL text. Started extra units are rounded up. With base max 5,
             ' base amount 100, extra 10 and weight 7.3: ceiling(2.3) = 3, so 3 * 10 + 100 = 130. A
             ' weight of exactly 5 gives ceiling(0) = 0, which is just the base amount.
-            Qry.Selected(Of WELVAVEX.AccesoDatos.TField)(New WELVAVEX.AccesoDatos.TField("", _
+            Qry.Selected(New WELVAVEX.AccesoDatos.TField("", _
             "case When  Gasto_Peso_Base_Maximo <= " & pPeso.ToString(System.Globalization.CultureInfo.InvariantCulture) & " then " & _
              "(ceiling(" & pPeso.ToString(System.Globalization.CultureInfo.InvariantCulture) & " - Gasto_Peso_Base_Maximo) * Gasto_Monto_Peso_Extra) " & _
                      " + Gasto_Monto_Base_Maximo " & _
             " else Gasto_Monto_Base_Maximo " & _
             " End", "Monto"))
             Qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio", True))
-            Qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-            (New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            Qry.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
                     Return Qry.Data.Rows(0)("Monto")
@@ -339,11 +325,10 @@ Public Class TEcoGastoEnvioXArticulo
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim qry As New TQuery(_Transaccion.Conexion)
-        qry.Selected(Of WELVAVEX.AccesoDatos.TMax)(New WELVAVEX.AccesoDatos.TMax(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), "Maximo"))
+        qry.Selected(New WELVAVEX.AccesoDatos.TMax(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), "Maximo"))
         qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Articulo", "A", True))
 
-        qry.Where(Of WELVAVEX.AccesoDatos.TField, WELVAVEX.AccesoDatos.TValue) _
-         (New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+        qry.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
         If qry.Open Then
             If IsDBNull(qry.Data.Rows(0)("Maximo")) Then
                 Return 1

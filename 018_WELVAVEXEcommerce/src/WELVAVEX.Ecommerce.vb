@@ -38,7 +38,7 @@ Partial Public Class TEcoArticulo
                     xLista = (From xDatos As DataRow In xTQuery.Data.Rows
                               Select New AccesoTablas.TRegVariacionArticulo With {
                                   .Atributo_Nombre = xDatos("Nombre"),
-                                  .Atributo_Valor = xDatos("Valor")
+                                  .Valor = xDatos("Valor")
                 }).ToList
 
                     Return xLista

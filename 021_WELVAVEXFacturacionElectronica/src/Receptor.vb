@@ -10,6 +10,8 @@ Public Class Receptor
     Public Id As Integer = 0
     Public Nombre As String = ""
     Public TipoIdentificacion As String = ""
+    ''' <summary>The identification format id (TipoIdentificacion.Tipo_Formato_id) the service gives the receptor.</summary>
+    Public Identificacion_Formato As Integer = 0
     Public NumIdentificacion As String = ""
     Public NumIdentificacion_Con_Formato As String = ""
     Public NumIdentificacionExtranjero As String = ""

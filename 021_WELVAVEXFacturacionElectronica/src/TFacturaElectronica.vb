@@ -136,7 +136,7 @@ Public Class TFacturaElectronica
                         ' rolled back and the queue row stays as it was for the next run.
                         _Transaccion.BeginTransaction()
                         ' Nothing also comes back without touching _MsgError when the document
-                        ' type is NA or the chain has the component off. The attempt is then
+                        ' type is NA or the company has the component off. The attempt is then
                         ' counted with whatever message _MsgError already held.
                         If Not IsNothing(_Resp) Then
                             'Se actualizan los datos 
@@ -205,9 +205,9 @@ Public Class TFacturaElectronica
 
             'Se valida si se genera o no la factura electrónica
             If Datos.Tables("Encabezado").Rows(0)("SubDoc_Tipo_Consecutivo") <> "NA" Then
-                ' The comparison is exact, so any value other than "SI" skips the electronic
-                ' document and returns Nothing.
-                If _ParamCadena.Param.Utiliza_Factura_Electronica = "SI" Then
+                ' The switch is the company parameter Utiliza_Factura_Electronica (stored "SI"); when it
+                ' is off the electronic document is skipped and Nothing returned.
+                If _ParamEmpresa.Param.Utiliza_Factura_Electronica Then
                     Try
 
                         'Primero hay que validar que el servicio de Factura Electrónica está funcionando, hacer el pin
@@ -417,6 +417,7 @@ Public Class TFacturaElectronica
         Datos.Tables.Add(Consulta_Factura_Encabezado(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id, pOrigen))
         Datos.Tables.Add(Consulta_Factura_Detalle(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
         Datos.Tables.Add(Consulta_Factura_Servicios(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
+        Datos.Tables.Add(Consulta_Factura_Impuestos(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
         ' Payment rows are loaded only for type 1, and return references only for types 3 and
         ' 5.
         If pTipoDoc_Id = 1 Then Datos.Tables.Add(Consulta_Factura_FormaPago(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
@@ -458,6 +459,16 @@ Public Class TFacturaElectronica
                 _Resultado = New DataTable
             End If
         End If
+        Return _Resultado
+    End Function
+
+    ''' <summary>
+    ''' The line taxes that Construir_Factura_Detalle_Impuestos reads as "Impuestos"; a document
+    ''' with no tax rows gets an empty table.
+    ''' </summary>
+    Private Function Consulta_Factura_Impuestos(pEmp_id As Integer, pTipoDoc_Id As Integer, pSuc_id As Integer, pCaja_id As Integer, pFactura_Id As Integer) As DataTable
+        Dim _Resultado As DataTable = Me.Crea_Query_Impuestos(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id, "Ticket")
+        If _Resultado.Rows.Count = 0 Then _Resultado = Me.Crea_Query_Impuestos(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id, "Factura")
         Return _Resultado
     End Function
 
@@ -577,6 +588,10 @@ Public Class TFacturaElectronica
         _Query.Selected(New TField("A", "Factura_Num_Contingencia"))
         _Query.Selected(New TField("A", "Formato_id_Identificacion"))
         _Query.Selected(New TField("A", "Factura_Correo"))
+        _Query.Selected(New TField("A", "Factura_Exonera_Tipo"))
+        _Query.Selected(New TField("A", "Factura_Exonera_NumDoc"))
+        _Query.Selected(New TField("A", "Factura_Exonera_Nombre"))
+        _Query.Selected(New TField("A", "Factura_Exonera_Fecha"))
 
         _Query.From(New TFrom(pTabla, "A", True))
         _Query.From(New TFrom("Cliente", "B", True))
@@ -638,6 +653,30 @@ Public Class TFacturaElectronica
             End If
         Else
             Throw New Exception("Error al consultar el detalle. " & _Query.MSG_Error)
+        End If
+
+    End Function
+
+    Private Function Crea_Query_Impuestos(pEmp_id As Integer, pTipoDoc_Id As Integer, pSuc_id As Integer, pCaja_id As Integer, pFactura_Id As Integer, pTabla As String) As DataTable
+        Dim _Query As New TQuery(_Transaccion.Conexion)
+
+        _Query.Selected(New TField("A", "Articulo_Id"))
+        _Query.Selected(New TField("A", "Impuesto_Id"))
+        _Query.Selected(New TField("A", "Impuesto_Porc_Original", "Porc_Original"))
+        _Query.Selected(New TField("A", "Impuesto_Porc_Exoneracion", "Porc_Exoneracion"))
+
+        _Query.From(New TFrom(pTabla & "_Detalle_Impuestos", "A", True))
+
+        _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+        _Query.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+        _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+        _Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
+        _Query.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
+        If _Query.Open Then
+            _Query.Data.TableName = "Impuestos"
+            Return _Query.Data
+        Else
+            Throw New Exception("Error al consultar los impuestos. " & _Query.MSG_Error)
         End If
 
     End Function

@@ -84,7 +84,7 @@ Public Class TRepBitacora_Transacciones
             .From(New TFrom("Factura_Encabezado", True))
             .Where(New TField("", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumento))
+            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumentos))
             .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
             ' Strict less-than on the day after Fecha_Fin covers the whole end day: if Fecha_Fin
             ' is the 10th, rows up to 23:59 on the 10th are kept.
@@ -112,7 +112,7 @@ Public Class TRepBitacora_Transacciones
             .From(New TFrom("Ticket_Encabezado", True))
             .Where(New TField("", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumento))
+            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumentos))
             .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 

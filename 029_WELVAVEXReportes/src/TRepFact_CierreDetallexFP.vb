@@ -12,7 +12,7 @@ Public Class TRepFact_CierreDetallexFP
     Protected Overrides Sub Generar_Query()
         ' Maps the stored closing state to its display label: OPEN becomes ABIERTO and CLOSE
         ' becomes CERRADO.
-        Dim Idetifica_Cierre As New TCase(New TField("CI", "Cierre_Estado"), , "Cierre_Estado")
+        Dim Idetifica_Cierre As New TCase(New TField("CI", "Cierre_Estado"), Nothing, "Cierre_Estado")
         With Idetifica_Cierre
             .AddWhen(New TValue("OPEN"), New TValue("ABIERTO"))
             .AddWhen(New TValue("CLOSE"), New TValue("CERRADO"))
@@ -108,7 +108,7 @@ Public Class TRepFact_CierreDetallexFP
         Dim Recc As New TQuery(_Transaccion.Conexion)
         Dim Rec_Cxc As New TQuery(_Transaccion.Conexion)
 
-        Dim Documento_Tip1 As New TCase(New TField("FE", "TipoDoc_ID"), , "TipoDoc")
+        Dim Documento_Tip1 As New TCase(New TField("FE", "TipoDoc_ID"), Nothing, "TipoDoc")
         With Documento_Tip1
             .AddWhen(New TValue(1), New TValue("CONT"))
             .AddWhen(New TValue(2), New TValue("APART"))
@@ -117,7 +117,7 @@ Public Class TRepFact_CierreDetallexFP
             .AddWhen(New TValue(5), New TValue("DEVCEDI"))
         End With
 
-        Dim Documento_Tip2 As New TCase(New TField("TE", "TipoDoc_ID"), , "TipoDoc")
+        Dim Documento_Tip2 As New TCase(New TField("TE", "TipoDoc_ID"), Nothing, "TipoDoc")
         With Documento_Tip2
             .AddWhen(New TValue(1), New TValue("CONT"))
             .AddWhen(New TValue(2), New TValue("APART"))

@@ -29,7 +29,7 @@ Public Class TRepFact_VentasXCajero
             ' with the rest at 0 gives 150. In SQL, a NULL in any one of them makes the whole sum
             ' NULL.
             Dim Pago As New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TField("E", "Factura_FP_Efectivo"), OperacionExp.Suma, New TField("E", "Factura_FP_Tarjeta")), OperacionExp.Suma, New TField("E", "Factura_FP_Cheque")), OperacionExp.Suma, New TField("E", "Factura_FP_Monedero")), OperacionExp.Suma, New TField("E", "Factura_FP_NotaCredito")), OperacionExp.Suma, New TField("E", "Factura_FP_Cupon")), OperacionExp.Suma, New TField("E", "Factura_FP_Puntos"), "Pago")
-            Dim Case_TipoDoc As New TCase(New TField("E", "TipoDoc_Id"), , "Tipo_Nombre")
+            Dim Case_TipoDoc As New TCase(New TField("E", "TipoDoc_Id"), Nothing, "Tipo_Nombre")
 
             'Se agregan los filtros para el CASE
             Dim Param As New Welvavex.Parametros.TParametrosGeneral(Me._Transaccion.Conexion)
@@ -104,7 +104,7 @@ Public Class TRepFact_VentasXCajero
         '-------------------------------------------------------------------
         With _Querys
             Dim Pago As New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TExpOperation(New TField("E", "Factura_FP_Efectivo"), OperacionExp.Suma, New TField("E", "Factura_FP_Tarjeta")), OperacionExp.Suma, New TField("E", "Factura_FP_Cheque")), OperacionExp.Suma, New TField("E", "Factura_FP_Monedero")), OperacionExp.Suma, New TField("E", "Factura_FP_NotaCredito")), OperacionExp.Suma, New TField("E", "Factura_FP_Cupon")), OperacionExp.Suma, New TField("E", "Factura_FP_Puntos"), "Pago")
-            Dim Case_TipoDoc As New TCase(New TField("E", "TipoDoc_Id"), , "Tipo_Nombre")
+            Dim Case_TipoDoc As New TCase(New TField("E", "TipoDoc_Id"), Nothing, "Tipo_Nombre")
 
             'Se agregan los filtros para el CASE
             Dim Param As New Welvavex.Parametros.TParametrosGeneral(Me._Transaccion.Conexion)

@@ -14,6 +14,10 @@ CREATE OPERATOR <> (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = sql_bool_n
 CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_eq);
 CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_ne);
 
+-- LIKE on a number column compares its text, as SQL Server converts it
+CREATE FUNCTION sql_int_like(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
+CREATE OPERATOR ~~ (LEFTARG = integer, RIGHTARG = text, FUNCTION = sql_int_like);
+
 -- '+' between strings, and datetime + days
 CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 CREATE FUNCTION sql_add_days(timestamp, numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1 + $2 * interval ''1 day''';

@@ -21,6 +21,10 @@ Public Class ConexionTests
     <Fact>
     Public Sub Insert_y_lectura_de_un_usuario()
         Dim t As New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL))
+        Dim d As New TDelete(t.Conexion)
+        d.Table = "Seg_Usuario"
+        d.Where(New TField("Usuario_Id"), , New TValue(9101))
+        Assert.True(d.Execute(), d.MSG_Error)
         Dim i As New TInsert(t.Conexion)
         i.Table = "Seg_Usuario"
         i.Into("Usuario_Id", New TValue(9101))

@@ -1,0 +1,31 @@
+-- Comunicaciones tables (001_WELVAVEXComunicaciones TSincroniza): the branch synchronisation
+-- sessions (header) and their files per branch (detail).
+CREATE TABLE Sincronizacion_Encabezado (
+    Emp_Id int NOT NULL,
+    Sinc_Tipo varchar(3) NOT NULL,
+    Sinc_Id bigint NOT NULL,
+    Sinc_Fecha datetime NULL,
+    Sinc_Estructura varbinary(max) NULL,
+    Sinc_Estructura_Nombre varchar(150) NULL,
+    Sinc_Registros varbinary(max) NULL,
+    Sinc_Registros_Nombre varchar(150) NULL,
+    Sinc_Usuarios varbinary(max) NULL,
+    Sinc_Usuarios_Nombre varchar(150) NULL,
+    Sinc_Estado varchar(4) NULL,
+    Sinc_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Sinc_Tipo, Sinc_Id)
+)
+GO
+CREATE TABLE Sincronizacion_Detalle (
+    Emp_Id int NOT NULL,
+    Sinc_Tipo varchar(3) NOT NULL,
+    Sinc_Id bigint NOT NULL,
+    Sinc_Fecha datetime NULL,
+    Suc_Id int NOT NULL,
+    Detalle_Id int NOT NULL,
+    Detalle_Registros_Nombre varchar(150) NULL,
+    Detalle_Procesado bit NOT NULL DEFAULT 0,
+    Sinc_Detalle_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Sinc_Tipo, Sinc_Id, Detalle_Id)
+)
+GO

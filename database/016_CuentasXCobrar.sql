@@ -1,0 +1,449 @@
+-- Receivables tables (016_WELVAVEXCuentasXCobrar): receipts (cxc_Recibos and the point-of-sale
+-- CXC_Recibo with its payments and queue row), counters, notes, invoices, customers and agents.
+-- SQL Server script; one statement per batch. Columns as the code reads and writes them.
+CREATE TABLE cxc_Recibos (
+    Empresa bigint NULL,
+    Tipo bigint NULL,
+    Numero varchar(255) NULL,
+    Cliente bigint NULL,
+    Cobrador bigint NULL,
+    Sucursal bigint NULL,
+    TipoPago bigint NULL,
+    Fecha datetime NULL,
+    Monto float NULL,
+    Saldo float NULL,
+    Dif_Cambiario float NULL,
+    Concepto varchar(255) NULL,
+    Estado bigint NULL,
+    Moneda bigint NULL,
+    Debito_dif bit NULL,
+    CreacionLocal int NULL,
+    State bigint NULL,
+    Descuento float NULL,
+    impresiones bigint NULL,
+    Capital float NULL,
+    fecha_aplicacion datetime NULL,
+    id_tipodoc bigint NULL,
+    FechaTransaccion datetime NULL,
+    Caja_ID int NULL,
+    Fecha_Actualizacion datetime NULL,
+    Tramite bigint NULL,
+    CuentaContable bigint NULL,
+    FechaCierre datetime NULL,
+    rec_adicional varchar(255) NULL,
+    Tramite_Cad bigint NULL,
+    CierrePV bigint NULL,
+    Enviado_BAAN bit NULL
+)
+GO
+CREATE TABLE cxc_Contadores (
+    Value int NULL,
+    Nombre varchar(255) NULL,
+    Empresa int NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE CXC_Recibo (
+    Cierre_Id bigint NULL,
+    Emp_Id bigint NULL,
+    Suc_Id bigint NULL,
+    Caja_Id int NULL,
+    Recibo_Id varchar(255) NULL,
+    Tipo_Id bigint NULL,
+    Cliente_id bigint NULL,
+    Cobrador_id bigint NULL,
+    Moneda_id bigint NULL,
+    Recibo_Fecha datetime NULL,
+    Recibo_Monto float NULL,
+    Recibo_Saldo float NULL,
+    Recibo_Concepto varchar(255) NULL,
+    Operacion_id bigint NULL,
+    Recibo_Clase int NULL,
+    Recibo_Estado varchar(255) NULL,
+    Usuario_id int NULL,
+    Recibo_FP_Efectivo float NULL,
+    Recibo_FP_Tarjeta float NULL,
+    Recibo_FP_Cheque float NULL,
+    Recibo_FP_Monedero float NULL,
+    Recibo_FP_NotaCredito float NULL,
+    Recibo_FP_Cupon float NULL,
+    Recibo_Redondeo float NULL,
+    Asiento_Id int NULL,
+    Recibo_Cambio_Efectivo float NULL,
+    Recibo_Servicio_Externo int NULL,
+    Suc_Id_Anula int NULL,
+    Caja_Id_Anula int NULL,
+    Cierre_Id_Anula int NULL,
+    Recibo_Tipo_Cambio float NULL,
+    Autorizador_Id int NULL,
+    Recibo_Mora float NULL,
+    Saldo_Anterior float NULL,
+    Saldo_Mora_Anterior float NULL,
+    Recibo_Fecha_Anula datetime NULL,
+    Cadena_id bigint NULL,
+    Usuario_Id_Anula int NULL,
+    Numero_Recibo_SAP int NULL,
+    Numero_Deposito_Cash_SAP int NULL,
+    Numero_Deposito_Cheques_SAP int NULL,
+    Numero_Deposito_Tarjetas_SAP int NULL,
+    Numero_Asiento_SAP int NULL
+)
+GO
+CREATE TABLE CXC_Recibo_Pago (
+    Suc_Id bigint NULL,
+    Caja_Id int NULL,
+    Recibo_Id varchar(255) NULL,
+    Pago_id int NULL,
+    Pago_Numero varchar(255) NULL,
+    Pago_Fecha datetime NULL,
+    Pago_Descripcion varchar(255) NULL,
+    Banco_Id int NULL,
+    Pago_Total float NULL,
+    Pago_Total_Moneda decimal(19,4) NULL,
+    Pago_Total_Tipo_Cambio decimal(19,4) NULL,
+    Moneda_Id int NULL,
+    Emp_Id bigint NULL,
+    Tipo_Id int NULL,
+    Pago_Anulado bit NULL,
+    Pago_Aprovacion varchar(255) NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Tarjeta_id int NULL,
+    Pago_Suc_Ref int NULL,
+    Pago_Caj_Ref int NULL,
+    Pago_Fac_Ref int NULL,
+    Autorizador_Id int NULL,
+    Recibo_Tipo_Id bigint NULL,
+    Pago_Retirado bit NULL,
+    Cierre_Id int NULL
+)
+GO
+CREATE TABLE CXC_Recibo_Documentos (
+    TipoDocDetalle varchar(255) NULL,
+    NumDocDetalle varchar(255) NULL,
+    Fecha varchar(255) NULL,
+    Abono float NULL,
+    Emp_Id bigint NULL,
+    Suc_id bigint NULL,
+    Caja_id int NULL,
+    Tipo_id int NULL,
+    Recibo_id varchar(255) NULL,
+    NumDocDetalleIdent varchar(255) NULL,
+    Saldo_DocDetalle float NULL,
+    Moneda_DocDetalle int NULL,
+    Documento_SAP varchar(255) NULL
+)
+GO
+CREATE TABLE Ticket_Cola_Acumulados (
+    Emp_Id bigint NULL,
+    Suc_Id bigint NULL,
+    Caja_Id int NULL,
+    Factura_Id varchar(255) NULL,
+    Factura_Tipo int NULL,
+    Cierre_Id bigint NULL,
+    Factura_Aplicada bit NULL,
+    Factura_Fecha datetime NULL,
+    TipoDoc_Factura int NULL,
+    Suc_Factura int NULL,
+    Caja_Factura int NULL,
+    Documento_Id int NULL,
+    MonederoTarj_Id varchar(255) NULL
+)
+GO
+CREATE TABLE cxc_Notas (
+    Saldo float NULL,
+    Estado bigint NULL,
+    Tipo bigint NULL,
+    Numero varchar(255) NULL,
+    Empresa bigint NULL,
+    Cliente bigint NULL,
+    Fecha datetime NULL,
+    Vencimiento datetime NULL,
+    Usuario varchar(255) NULL,
+    Monto float NULL,
+    Concepto varchar(255) NULL,
+    Moneda bigint NULL,
+    Sucursal int NULL,
+    CreacionLocal bit NULL,
+    CopiasPrint bigint NULL,
+    State bigint NULL,
+    Tramite int NULL,
+    pendiente bit NULL,
+    ImpVentas float NULL,
+    Subtotal float NULL,
+    Descuento float NULL,
+    id_tipodoc bigint NULL,
+    FechaTransaccion datetime NULL,
+    TramiteCad bigint NULL,
+    TipoReversion bigint NULL,
+    Fecha_Actualizacion datetime NULL,
+    EsMora int NULL,
+    FechaCierre datetime NULL,
+    FechaReversion datetime NULL
+)
+GO
+CREATE TABLE cxc_DetalleNotasCuentas (
+    Empresa bigint NULL,
+    TipoDocumento bigint NULL,
+    NumDocumento varchar(255) NULL,
+    NumLinea int NULL,
+    CuentaConta int NULL,
+    Monto float NULL,
+    Credito bit NULL,
+    Descripcion varchar(255) NULL,
+    Fecha_Actualizacion datetime NULL,
+    Tipo varchar(255) NULL
+)
+GO
+CREATE TABLE cxc_DetalleDocumentos (
+    TipoDocPadre int NULL,
+    NumDocPadre varchar(255) NULL,
+    TipoDocDetalle bigint NULL,
+    NumDocDetalle varchar(255) NULL,
+    Abono float NULL,
+    Fecha datetime NULL,
+    Saldo_DocDetalle int NULL,
+    id_empresa bigint NULL,
+    Moneda_DocDetalle int NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE cxc_Clientes (
+    Empresa int NULL,
+    ID int NULL,
+    -- The customer number (the CXC_SigContador_LDCOM counter); the code compares it with numeric ids
+    -- (TCXCNotas.Obtener_Cliente_CXC, TCXCCliente.vb:224).
+    Numero bigint NULL,
+    Saldo_Acreedor float NULL,
+    Fecha_UltPago datetime NULL,
+    Fecha_UltMovi datetime NULL,
+    Nombre varchar(255) NULL,
+    Plazo int NULL,
+    Cedula varchar(255) NULL,
+    Fecha_Ingreso datetime NULL,
+    Contacto varchar(255) NULL,
+    Juridico bit NULL,
+    Nacional bit NULL,
+    Telefono1 varchar(255) NULL,
+    Fax varchar(255) NULL,
+    Direccion varchar(255) NULL,
+    Pais varchar(255) NULL,
+    DirEstado varchar(255) NULL,
+    Ciudad varchar(255) NULL,
+    Apartado varchar(255) NULL,
+    Zona int NULL,
+    Categoria int NULL,
+    Vendedor int NULL,
+    Cobrador int NULL,
+    SoloEfectivo bit NULL,
+    Dia_Tramite varchar(255) NULL,
+    Dia_Cobro varchar(255) NULL,
+    TipoPlazo int NULL,
+    Interes_Mora decimal(19,4) NULL,
+    Dias_Gracia int NULL,
+    Limite_Credito float NULL,
+    Porc_capital int NULL,
+    Porc_Dsc int NULL,
+    Cadena int NULL,
+    Tipo_Precio int NULL,
+    Descuento_Ventas float NULL,
+    Exento int NULL,
+    Moneda int NULL,
+    TelCelular varchar(255) NULL,
+    Email varchar(255) NULL,
+    TelResidencia varchar(255) NULL,
+    AplicaDiaPrimero bit NULL,
+    Telefono varchar(255) NULL,
+    Nombre_Corto varchar(255) NULL,
+    Tipo_Cliente int NULL,
+    InicioDiaPrimero int NULL,
+    Vencidas bit NULL,
+    Fecha_Actualizacion datetime NULL,
+    Dias_ProntoPago int NULL,
+    Cuenta_Mora bigint NULL
+)
+GO
+CREATE TABLE CxC_Facturas (
+    Saldo float NULL,
+    Empresa bigint NULL,
+    Cliente bigint NULL,
+    Numero varchar(255) NULL,
+    Estado int NULL,
+    Tipo bigint NULL,
+    Fecha datetime NULL,
+    Vencimiento datetime NULL,
+    Moneda bigint NULL,
+    Contado bit NULL,
+    Monto float NULL,
+    subtotal float NULL,
+    Cobro_capital bit NULL,
+    Concepto varchar(255) NULL,
+    Tramite bigint NULL,
+    State bigint NULL,
+    Pendiente bit NULL,
+    Vendedor bigint NULL,
+    Cobrador bigint NULL,
+    Sucursal int NULL,
+    CreacionLocal bit NULL,
+    SubExento float NULL,
+    descuento float NULL,
+    ImpVentas float NULL,
+    Capital bit NULL,
+    comision float NULL,
+    FechaTransaccion datetime NULL,
+    Puede_Tramitar bit NULL,
+    Fecha_Actualizacion datetime NULL,
+    FechaCierre datetime NULL,
+    DiaPrimero bit NULL,
+    FechaDiaPrimero datetime NULL,
+    plantilla bit NULL,
+    id_tipodoc bigint NULL,
+    Fecha_Tramitacion datetime NULL,
+    TramiteCad bigint NULL
+)
+GO
+CREATE TABLE cxc_DetalleFactCuentas (
+    Empresa bigint NULL,
+    TipoDocumento bigint NULL,
+    NumDocumento varchar(255) NULL,
+    NumLinea int NULL,
+    CuentaConta int NULL,
+    Monto decimal(19,4) NULL,
+    Credito bit NULL,
+    Descripcion varchar(255) NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE cxc_DetalleReciboCuentas (
+    Empresa bigint NULL,
+    TipoDocumento bigint NULL,
+    NumDocumento varchar(255) NULL,
+    NumLinea int NULL,
+    CuentaConta int NULL,
+    Monto decimal(19,4) NULL,
+    Credito int NULL,
+    Descripcion varchar(255) NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE cxc_ReciboFormaPago (
+    Empresa bigint NULL,
+    Tipo bigint NULL,
+    Recibo varchar(255) NULL,
+    indEfectivo int NULL,
+    indCheque int NULL,
+    indConta int NULL,
+    indCxp int NULL,
+    Efectivo int NULL,
+    Cheque int NULL,
+    Conta float NULL,
+    Cxp int NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE cxc_Cuotas (
+    Empresa bigint NULL,
+    Agente bigint NULL,
+    Tipo int NULL,
+    Mes int NULL,
+    Ano int NULL,
+    Pronostico int NULL,
+    Monto float NULL,
+    Comision int NULL
+)
+GO
+CREATE TABLE cxc_tramites (
+    Saldo float NULL,
+    Estado varchar(255) NULL,
+    Empresa int NULL,
+    tramite bigint NULL,
+    Aplicado varchar(255) NULL
+)
+GO
+CREATE TABLE CxC_Parametros (
+    TipoDocMora bigint NULL,
+    Empresa int NULL
+)
+GO
+CREATE TABLE cxc_Parametros_Pantalla (
+    Empresa int NULL,
+    Parametro_Nombre varchar(255) NULL,
+    Parametro_Valor varchar(255) NULL
+)
+GO
+CREATE TABLE cxc_auditoria (
+    Empresa int NULL,
+    TipoDocumento bigint NULL,
+    NumDocumento varchar(255) NULL,
+    Fecha datetime NULL,
+    Usuario varchar(255) NULL,
+    Comentario varchar(255) NULL
+)
+GO
+CREATE TABLE cxc_Agentes (
+    Nombre varchar(255) NULL,
+    Empresa int NULL,
+    ID int NULL,
+    Tipo varchar(255) NULL,
+    Codigo varchar(255) NULL,
+    Nombre1 varchar(255) NULL,
+    Apellido1 varchar(255) NULL,
+    Apellido2 varchar(255) NULL,
+    Comision_Venta bit NULL,
+    Comision_Cobro bit NULL,
+    Moneda bigint NULL,
+    Comentario varchar(255) NULL,
+    PasaFacturas bit NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE CxC_Recibo_ServExterno (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Recibo_Id int NULL,
+    Tipo_Id int NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Servicio_Recibo_Estado varchar(255) NULL,
+    Recibo_Servicio_Externo varchar(255) NULL,
+    pTipoMensaje int NULL,
+    pReferencia varchar(255) NULL,
+    pMonto float NULL,
+    FechaTransaccion datetime NULL,
+    Servicio_Empresa varchar(255) NULL,
+    Servicio_Recibo_Moneda varchar(255) NULL,
+    Servicio_Llave_Consulta varchar(255) NULL,
+    Servicio_Recibo_Numero varchar(255) NULL,
+    Servicio_Recibo_Consecutivo varchar(255) NULL,
+    NumAutorizacion varchar(255) NULL,
+    Recibo_Moneda_Tipo_Cambio float NULL,
+    Servicio_Nombre varchar(255) NULL,
+    Servicio_Agencia varchar(255) NULL,
+    Mensaje varchar(255) NULL,
+    Servicio_Recibo_Periodo varchar(255) NULL,
+    Servicio_Recibo_Vencimiento datetime NULL,
+    Servicio_Recibo_Cliente varchar(255) NULL,
+    Servicio_Recibo_Conceptos_Informativos varchar(255) NULL,
+    Servicio_Recibo_Conceptos_Pagos varchar(255) NULL,
+    Articulo_Id varchar(255) NULL,
+    Articulo_Nombre varchar(255) NULL,
+    pApMaterno varchar(255) NULL,
+    pSKU varchar(255) NULL,
+    pTipoServicio varchar(255) NULL,
+    rCodigoRespuesta varchar(255) NULL,
+    Proveedor bigint NULL,
+    Comision float NULL,
+    Servicio_Codigo_Externo varchar(255) NULL
+)
+GO
+CREATE TABLE Monedas (
+    ID int NULL,
+    Empresa int NULL,
+    Nombre varchar(255) NULL,
+    Nombre_Corto varchar(255) NULL,
+    Descripcion varchar(255) NULL,
+    Es_Base bit NULL,
+    Fecha_Actualizacion datetime NULL,
+    Codigo varchar(255) NULL
+)
+GO

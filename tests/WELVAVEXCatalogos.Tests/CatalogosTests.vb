@@ -1,0 +1,195 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.BITACORASQL
+Imports WELVAVEX.Catalogos
+Imports Xunit
+
+''' <summary>Connection to the SQL Server stand-in and the rows the tests prepare (companies 11000-11999).</summary>
+Public Module Base
+    Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
+        "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
+    Private ReadOnly _Azar As New Random()
+
+    Public Function Conexion() As Acceso_Generico
+        Return New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion
+    End Function
+
+    ''' <summary>A company of this run's own, so that reruns and other projects do not share its rows.</summary>
+    Public Function Empresa_Nueva() As Integer
+        SyncLock _Azar
+            Return 11000 + _Azar.Next(1, 999)
+        End SyncLock
+    End Function
+
+    Public Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+End Module
+
+Public Class ArticuloTests
+
+    Private Function Articulo_Nuevo(pEmpresa As Integer, pCodigo As String, pNombre As String) As TArticulo
+        Dim vArticulo As New TArticulo(Conexion())
+        vArticulo.Col.Initialize()
+        With vArticulo.Col
+            .Emp_Id = pEmpresa
+            .Articulo_Id = pCodigo
+            .Nombre = pNombre
+            .Nombre_Corto = pNombre
+            .Precio1 = 1500
+            .Articulo_Nuevo_Eco_FecInicial = #1/1/1900#
+            .Articulo_Nuevo_Eco_FecFinal = #1/1/1900#
+        End With
+        Return vArticulo
+    End Function
+
+    <Fact>
+    Public Sub Alta_ConsultaPorEquivalente_YCambio()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "A" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim vArticulo = Articulo_Nuevo(vEmpresa, vCodigo, "Arroz 1kg")
+        Assert.True(vArticulo.Insert(), vArticulo.MSG_Error)
+        Assert.Equal("Arroz 1kg", Escalar("Select Articulo_Nombre From Articulo_Info Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo))
+
+        ' A scanned equivalent code finds the base article.
+        Escalar("Insert Into Articulo_Equivalente (Emp_Id, Articulo_Id, Equivalente_Id, Equivalente_Principal) Values (@p0, @p1, @p2, 0)", vEmpresa, vCodigo, "E" & vCodigo)
+        Dim vConsulta As New TArticulo(Conexion())
+        vConsulta.Col.Emp_Id = vEmpresa
+        vConsulta.Col.Articulo_Id = "E" & vCodigo
+        Assert.True(vConsulta.ListKey(), vConsulta.MSG_Error)
+        Assert.Equal(vCodigo, vConsulta.Col.Articulo_Id)
+        Assert.Equal("Arroz 1kg", vConsulta.Col.Nombre)
+        Assert.Equal(1500.0, CDbl(vConsulta.Col.Precio1))
+
+        vConsulta.Col.Nombre = "Arroz blanco 1kg"
+        Assert.True(vConsulta.Modify(), vConsulta.MSG_Error)
+        Dim vOtra As New TArticulo(Conexion())
+        vOtra.Col.Emp_Id = vEmpresa
+        vOtra.Col.Articulo_Id = vCodigo
+        Assert.True(vOtra.ListKey())
+        Assert.Equal("Arroz blanco 1kg", vOtra.Col.Nombre)
+        Assert.Equal("Arroz blanco 1kg", Escalar("Select Articulo_Nombre From Articulo_Info Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo))
+
+        ' An unknown code is no error: False with an empty message.
+        vOtra.Col.Articulo_Id = "NO" & vCodigo
+        Assert.False(vOtra.ListKey())
+        Assert.Equal("", vOtra.MSG_Error)
+    End Sub
+
+    <Fact>
+    Public Sub Alta_Repetida_VuelveFalse_ConElMensaje_YNoDejaMedioArticulo()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "D" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Assert.True(Articulo_Nuevo(vEmpresa, vCodigo, "Frijol").Insert())
+        Escalar("Delete From Articulo_Info Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo)
+
+        Dim vRepetido = Articulo_Nuevo(vEmpresa, vCodigo, "Frijol rojo")
+        Assert.False(vRepetido.Insert())
+        Assert.False(String.IsNullOrEmpty(vRepetido.MSG_Error))
+        ' The failed insert is rolled back as a whole: no Articulo_Info row without its Articulo row.
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Articulo_Info Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo)))
+        Assert.Equal("Frijol", Escalar("Select Articulo_Nombre From Articulo Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo))
+    End Sub
+
+    <Fact>
+    Public Sub CodigoDeBarras_CalculaElDigito_YRechazaLoInvalido()
+        Dim vArticulo As New TArticulo(Conexion())
+        Assert.True(vArticulo.Validar_Codigo_Barra("4006381333930", "GTIN", True))
+        Assert.Equal("4006381333931", vArticulo.Codigo_Validado)
+        Assert.False(vArticulo.Validar_Codigo_Barra("12345", "GTIN", True))
+        Assert.Contains("GTIN", vArticulo.MSG_Error)
+        Assert.False(vArticulo.Validar_Codigo_Barra("40063813339X0", "GTIN", True))
+        Assert.False(vArticulo.Validar_Codigo_Barra("4006381333930", "gtin", True))
+    End Sub
+End Class
+
+Public Class CatalogoTests
+
+    <Fact>
+    Public Sub Aduana_TomaElSiguienteNumeroDeSuEmpresa()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vIds As New List(Of Integer)
+        For Each vNombre In {"Peñas Blancas", "Paso Canoas"}
+            Dim vAduana As New TAduana(Conexion())
+            vAduana.Col.Initialize()
+            vAduana.Col.Emp_Id = vEmpresa
+            vAduana.Col.Nombre = vNombre
+            Assert.True(vAduana.Insert(), vAduana.MSG_Error)
+            vIds.Add(CInt(Escalar("Select Aduana_Id From Aduana Where Emp_Id = @p0 And Aduana_Nombre = @p1", vEmpresa, vNombre)))
+        Next
+        Assert.Equal(vIds(0) + 1, vIds(1))
+        Dim vMaximo = CInt(Escalar("Select Max(Aduana_Id) From Aduana Where Emp_Id = @p0", vEmpresa))
+        Assert.Equal(vIds(1), vMaximo)
+    End Sub
+
+    <Fact>
+    Public Sub Cambio_De_Moneda_UsaLaTasaVigenteEnLaFecha()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Moneda_Cambio Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Parametro Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Empresa Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Empresa (Emp_Id, Emp_Nombre) Values (@p0, 'Empresa de prueba')", vEmpresa)
+        Escalar("Insert Into Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 'Moneda_Local', '1')", vEmpresa)
+        Escalar("Insert Into Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 'Moneda_Dolar', '2')", vEmpresa)
+        For Each vTasa In {New Object() {#1/1/2026#, 500.0}, New Object() {#3/1/2026#, 520.0}, New Object() {#6/1/2026#, 999.0}}
+            Escalar("Insert Into Moneda_Cambio (Emp_Id, Moneda_Id, Fecha_Id, Cambio_Monto) Values (@p0, 2, @p1, @p2)", vEmpresa, vTasa(0), vTasa(1))
+        Next
+
+        Dim vCambio As New TMonedaCambio(Conexion())
+        Assert.Equal(100.0, vCambio.Aplica_Cambio(vEmpresa, 1, 2, #4/1/2026#, 52000.0), 6)
+        Assert.Equal(5000.0, vCambio.Aplica_Cambio(vEmpresa, 2, 1, #2/1/2026#, 10.0), 6)
+        Assert.Equal(1.0, vCambio.Devuelve_Diferencial(vEmpresa, #4/1/2026#, 1))
+        ' No rate on or before the date: -1.
+        Assert.Equal(-1.0, vCambio.Devuelve_Diferencial(vEmpresa, #12/1/2025#, 2))
+    End Sub
+
+    <Fact>
+    Public Sub SinLicencia_LaSucursalSeRechaza()
+        Dim vLicencia As New TLicencia(Conexion())
+        Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
+        Assert.Equal("No existe la licencia asociada a la sucursal", vLicencia.MSG_Error)
+    End Sub
+End Class
+
+''' <summary>
+''' TBitacoraSQL writes through the synchronizer's connection (HKLM\Software\CyvoDor\Sincronizador):
+''' the fixture writes that key in a Mono registry folder of its own, pointing at the stand-in.
+''' </summary>
+Public Class RegistroSincronizador
+    Public Sub New()
+        Dim vCarpeta = Path.Combine(Path.GetTempPath(), "catalogos-tests-" & Process.GetCurrentProcess().Id)
+        Dim vLlave = Path.Combine(vCarpeta, "LocalMachine", "software", "cyvodor", "sincronizador")
+        Directory.CreateDirectory(vLlave)
+        File.WriteAllText(Path.Combine(vLlave, "values.xml"),
+            "<values><value name=""Conexion"" type=""string"">" & Security.SecurityElement.Escape(Cadena) &
+            "</value><value name=""Tipo"" type=""string"">MSSQL</value></values>")
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", vCarpeta)
+    End Sub
+End Class
+
+Public Class BitacoraSQLTests
+    Implements IClassFixture(Of RegistroSincronizador)
+
+    <Fact>
+    Public Sub Guardar_EscribeCadaSentencia_YLuegoLasOlvida()
+        Dim vReferencia = "R" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim vBitacora As New TBitacoraSQL()
+        vBitacora.Concepto = "TArticulo"
+        vBitacora.Add("Articulo_Equivalente", "Delete From Articulo_Equivalente Where Emp_Id = 11000", 11000, 1, 2, 3, vReferencia)
+        vBitacora.Add("Articulo_Atributo", "Delete From Articulo_Atributo Where Emp_Id = 11000", 11000, 1, 2, 3, vReferencia)
+        Assert.True(vBitacora.Guardar(), vBitacora.MSG_Error)
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From Bitacora_SQL Where Bitacora_Referencia = @p0 And Bitacora_Concepto = 'TArticulo' And Emp_Id = 11000 And Suc_Id = 1 And Caja_Id = 2 And Bodega_Id = 3", vReferencia)))
+        Assert.Equal("Delete From Articulo_Equivalente Where Emp_Id = 11000", Escalar("Select Bitacora_Sentencia From Bitacora_SQL Where Bitacora_Referencia = @p0 And Tabla_Nombre = 'Articulo_Equivalente'", vReferencia))
+        Assert.True(vBitacora.Guardar())
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From Bitacora_SQL Where Bitacora_Referencia = @p0", vReferencia)))
+    End Sub
+End Class

@@ -1,0 +1,134 @@
+Imports System.Data.SqlClient
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.Precio
+Imports Xunit
+
+''' <summary>Prices per branch and pricing policies, in companies 28000-28999 of the SQL Server stand-in.</summary>
+Public Class PrecioTests
+    Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
+        "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
+    Private Shared ReadOnly _Azar As New Random()
+
+    Private Shared Function Conexion() As Acceso_Generico
+        Return New TTransaction(New Acceso_MSSQLServer(_Cadena, TipoBaseDatos.MSSQL)).Conexion
+    End Function
+
+    Private Shared Function Empresa_Nueva() As Integer
+        SyncLock _Azar
+            Return 28000 + _Azar.Next(1, 999)
+        End SyncLock
+    End Function
+
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(_Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function Precio(pEmpresa As Integer, pSucursal As Integer, pArticulo As String, pPrecio1 As Decimal) As TPrecioArticuloXSucursal
+        Dim vPrecio As New TPrecioArticuloXSucursal(Conexion())
+        vPrecio.Col.Initialize()
+        With vPrecio.Col
+            .Emp_Id = pEmpresa
+            .Suc_Id = pSucursal
+            .Articulo_Id = pArticulo
+            .PAxS_Precio1 = pPrecio1
+            .PAxS_Precio1_Actual = 900
+            .PAxS_Estado = "P"
+            .PAxS_Fecha_Calculo = #1/15/2026#
+        End With
+        Return vPrecio
+    End Function
+
+    <Fact>
+    Public Sub PrecioPorSucursal_SeCambiaYSeBorraSoloEnSuSucursal()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "P" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Azucar 2kg')", vEmpresa, vArticulo)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 1000).Insert())
+        Assert.True(Precio(vEmpresa, 2, vArticulo, 1100).Insert())
+
+        Dim vSucursal1 = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vSucursal1.ListKey(), vSucursal1.MSG_Error)
+        Assert.Equal(1000D, vSucursal1.Col.PAxS_Precio1)
+        vSucursal1.Col.PAxS_Precio1 = 1250
+        Assert.True(vSucursal1.Modify(), vSucursal1.MSG_Error)
+
+        Dim vConsulta = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vConsulta.ListKey())
+        Assert.Equal(1250D, vConsulta.Col.PAxS_Precio1)
+        vConsulta = Precio(vEmpresa, 2, vArticulo, 0)
+        Assert.True(vConsulta.ListKey())
+        Assert.Equal(1100D, vConsulta.Col.PAxS_Precio1)
+
+        ' The branch list holds the branch's prices in the asked state only.
+        Dim vLista = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vLista.List(New ParamFilter With {.Empresa = vEmpresa, .Sucursal = 1, .Estado = "P"}))
+        Assert.Equal(1, vLista.Data.Tables(0).Rows.Count)
+        Assert.Equal(1250D, CDec(vLista.Data.Tables(0).Rows(0)("Precio1")))
+        Assert.True(vLista.List(New ParamFilter With {.Empresa = vEmpresa, .Sucursal = 1, .Estado = "A"}))
+        Assert.Equal(0, vLista.Data.Tables(0).Rows.Count)
+
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 0).Remove())
+        vConsulta = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.False(vConsulta.ListKey())
+        Assert.Equal("No hay datos", vConsulta.MSG_Error)
+        Assert.True(Precio(vEmpresa, 2, vArticulo, 0).ListKey())
+    End Sub
+
+    <Fact>
+    Public Sub PrecioRepetido_VuelveFalse_ConElMensaje()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "R" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 10).Insert())
+        Dim vRepetido = Precio(vEmpresa, 1, vArticulo, 20)
+        Assert.False(vRepetido.Insert())
+        Assert.False(String.IsNullOrEmpty(vRepetido.MSG_Error))
+    End Sub
+
+    Private Shared Function Politica(pEmpresa As Integer, pNombre As String) As TPrecioPolitica
+        Dim vPolitica As New TPrecioPolitica(Conexion())
+        vPolitica.Col.Initialize()
+        With vPolitica.Col
+            .Emp_Id = pEmpresa
+            .Politica_Nombre = pNombre
+            .Politica_Fecha_Inicio = #1/1/2026#
+            .Politica_Fecha_Final = #12/31/2026#
+            .Politica_Porcentaje_Monto_Aplicar = 12.5D
+            .Politica_Precio_Origen = "1"
+            .Politica_Precio_Destino = "2"
+            .sucursales = "1,2"
+        End With
+        Return vPolitica
+    End Function
+
+    <Fact>
+    Public Sub Politica_NumeraYOrdenaEnSuEmpresa_YAlBorrarseLlevaSusSucursales()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vPrimera = Politica(vEmpresa, "Margen 12.5")
+        Assert.True(vPrimera.Insert(), vPrimera.MSG_Error)
+        Dim vSegunda = Politica(vEmpresa, "Redondeo")
+        Assert.True(vSegunda.Insert(), vSegunda.MSG_Error)
+        Assert.Equal(vPrimera.Col.Politica_Id + 1, vSegunda.Col.Politica_Id)
+        Assert.Equal(vPrimera.Col.Politica_Orden + 1, vSegunda.Col.Politica_Orden)
+
+        Dim vConsulta = Politica(vEmpresa, "")
+        vConsulta.Col.Politica_Id = vPrimera.Col.Politica_Id
+        Assert.True(vConsulta.ListKey(), vConsulta.MSG_Error)
+        Assert.Equal("Margen 12.5", vConsulta.Col.Politica_Nombre)
+        Assert.Equal(12.5D, vConsulta.Col.Politica_Porcentaje_Monto_Aplicar)
+
+        Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, 1)", vEmpresa, vPrimera.Col.Politica_Id)
+        Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, 1)", vEmpresa, vSegunda.Col.Politica_Id)
+        Assert.True(vConsulta.Remove(), vConsulta.MSG_Error)
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Precio_Politica_X_Sucursal Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vPrimera.Col.Politica_Id)))
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Precio_Politica Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vPrimera.Col.Politica_Id)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Precio_Politica_X_Sucursal Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vSegunda.Col.Politica_Id)))
+    End Sub
+End Class
