@@ -14,6 +14,9 @@ Public Enum EEstado_Orden
     PENDIENTES
     RUTA
     TERMINADAS
+    ' Other names part 019 (Express, TExp_Orden_Monitor) uses.
+    Totales = PENDIENTES
+    En_Ruta = RUTA
 End Enum
 
 Public Enum EReciboFormaPago
@@ -151,6 +154,8 @@ Public Enum TParam
     Reducido = 53
     Tipo_Unidad = 54
     DiferentesDe = 55
+    ''' <summary>Part 025 TPedido.Asignar_Preparador: assigns the preparer without building the picking list.</summary>
+    RepMat = 56
     ' Other names the part 011 catalogues use for the members above.
     PorId = Codigo
     ByID = Codigo
@@ -246,6 +251,22 @@ Public Enum TParam
     PorCodigo = Codigo
     ' The text filter of part 021 (Tipo_Identificacion_FE).
     [String] = Nombre
+    ' Other names part 025 (Inventario) uses.
+    Activos = Activo
+    None = Ninguno
+    Pedido = Codigo
+    ' Other names part 019 (Express) uses.
+    ByNombres = Nombre
+    FiltrarId = Codigo
+    FiltrarNombre = Nombre
+    ' Part 020: search by vehicle plate number.
+    NumeroPlaca = 57
+    ' Other names part 020 uses.
+    FACTURA = Codigo
+    TEXT = Nombre
+    No = Codigo
+    Si = Nombre
+    Id_Tipo_Unidad = Tipo_Unidad
 End Enum
 
 
@@ -296,6 +317,12 @@ Public Enum OrigenDescuento As Integer
     Descuento_Laboratorio = 6
     Descuento_Venta_Bajo_Costo = 7
     Descuento_Lealtad = 8 'Desc_v_Lealtad, solamente master, detalle a nivel de Cliente - Cadena - MarcaItem - si se integra WELVAVEX.Polizas.
+    ' Part 020: discounts of an external product's category, client, department or provider, and
+    ' the insurer's discount.
+    ProductoExterno = 9
+    DescAseguradora = 10
+    ' Other names part 020 uses.
+    Cliente = Descuento_Cliente
 End Enum
 
 Public Enum TFacturaClase

@@ -5,5 +5,10 @@ Public Enum ListaTipoInterfazCedi
     ''' </summary>
     SQL
     SELTAVEX
+    ' Interface types part 025 compares Interfaz_Cedi_Tipo with by name.
+    Email
+    Base_Datos
+    PROVEEDOR
+    Tercero
 End Enum
 End Namespace

@@ -168,5 +168,7 @@ Public Class ParamFilter
     Public TipoMovId As Integer
     Public Monto_Factura As Double
     Public Utiliza_Marcas_Comerciales As Boolean
+    ''' <summary>Destination branch of part 025's claims (TReclamo); 0 means no filter.</summary>
+    Public Sucursal_Destino As Integer
 End Class
 End Namespace

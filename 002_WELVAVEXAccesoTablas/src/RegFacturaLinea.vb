@@ -821,6 +821,19 @@ Public Class TRegFacturaLinea
         End Set
     End Property
 
+    ' Article settings part 020 copies into the line.
+    Public Property Articulo_Servicio_Externo As Boolean
+    Public Property Precio_Maximo_Publico As Double
+    Public Property Descuento_Aseguradora As Double
+    ' Another name part 020 uses for Articulo_Aplica_Regalia.
+    Public Property Aplica_Regalia() As Boolean
+        Get
+            Return _Articulo_Aplica_Regalia
+        End Get
+        Set(ByVal value As Boolean)
+            _Articulo_Aplica_Regalia = value
+        End Set
+    End Property
 End Class
 
 ' ------------------------------------------------------------------
@@ -906,5 +919,10 @@ Public Class TRegFacturaPromocion
         _Cantidad = 0
     End Sub
 
+    ' The promotion's range and flags part 020 reads.
+    Public Property Porcentaje As Double
+    Public Property Cantidad_Final As Double
+    Public Property AplicaMonedero As Boolean
+    Public Property AplicaExpress As Boolean
 End Class
 End Namespace

@@ -7,5 +7,10 @@ Public Enum TArticuloVisibilidad
     BU      'Bodega UNica    'anteriormente existencia_bodega salia del campo Articulo.Visibilidad = 1
     CA      'Caja y Bodega
     OC      'Oculto con cerradura
+    ' Other names part 020 uses: both register and warehouse, or the register only.
+    Ambas = CA
+    VentasYcompras = CA
+    Solo_Punto_Venta = CB
+    SoloVentas = CB
 End Enum
 End Namespace

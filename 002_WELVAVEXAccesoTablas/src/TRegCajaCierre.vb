@@ -1479,5 +1479,7 @@ Public Class TRegCajaCierre
         End Set
     End Property
 
+    ' Part 020: Cierre_En_Local, the close made at the branch.
+    Public Property En_Local As Boolean
 End Class
 End Namespace

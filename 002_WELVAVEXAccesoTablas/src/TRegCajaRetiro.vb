@@ -299,5 +299,7 @@ Public Class TRegCajaRetiro
         Me._Transferencia = 0
         Me._Otra = 0
     End Sub
+    ' Part 020: True when the withdrawal closes the register.
+    Public Property EsCierre As Boolean
 End Class
 End Namespace

@@ -375,5 +375,7 @@ Public Class TRegColaInventario
         _SubDocumento_Id = Nothing
         _TipoDocumento_Id = Nothing
     End Sub
+    ' Part 020: the unit price less its discount.
+    Public Property Precio_con_Descuento As Double
 End Class
 End Namespace

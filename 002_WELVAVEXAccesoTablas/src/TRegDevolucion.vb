@@ -244,5 +244,7 @@ Public Class TRegDevolucion
         _TipoDoc_Factura = TTipoDoc.Factura_Contado
         _Detalle = Nothing
     End Sub
+    ' Part 020: the Factura_Clase of the returned document.
+    Public Property FacturaClase As Integer
 End Class
 End Namespace

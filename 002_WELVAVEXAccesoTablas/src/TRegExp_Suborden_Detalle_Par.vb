@@ -57,6 +57,9 @@ Public Class TRegExp_Suborden_Detalle_Par
         End Set
     End Property
 
+    ' Part 019 (TExp_Orden_Encabezado_Par.Eliminar_Orden_Completo) matches lines on it.
+    Public Property Subord_Id As Integer
+
     Private _Articulo_Id As String
     Public Property Articulo_Id() As String
         Get

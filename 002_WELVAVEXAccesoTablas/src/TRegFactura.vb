@@ -1318,6 +1318,69 @@ Public Class TRegFactura
         _FP_Otra = 0
         _Servicios_Impuesto_Devuelto = 0
     End Sub
+
+    ' Columns part 020 (Facturacion) reads into the invoice record.
+    Public Property Tipo_Identificacion As Integer
+    Public Property Porc_Retencion As Double
+    Public Property Porc_Percepcion As Double
+    Public Property Monto_Retencion As Double
+    Public Property Monto_Percepcion As Double
+    Public Property Marca_Comercial_Id As Integer
+    Public Property Identificacion_Correo As String
+    Public Property Identificacion_Correo_CC As String
+    Public Property Factura_Num_Contingencia As String
+    Public Property Factura_Num_Acceso As String
+    Public Property Factura_Autorizacion_DTE As String
+    Public Property Exonera_Registro_Doc As String
+    Public Property Descuento_Gravado As Double
+    Public Property Descuento_Exento As Double
+    Public Property Nivel1_Id As Integer
+    Public Property Nivel2_Id As Integer
+    Public Property Guidd As String
+    Public Property Cliente_Registro As String
+    Public Property Actividad_Economica As String
+
+    ' Other names part 020 uses for the exoneration fields above.
+    Public Property Exonera_Registro_Tipo() As String
+        Get
+            Return _Factura_Exonera_Tipo
+        End Get
+        Set(value As String)
+            _Factura_Exonera_Tipo = value
+        End Set
+    End Property
+    Public Property Exonera_Registro_Porc() As Double
+        Get
+            Return _Factura_Exonera_Porcentaje
+        End Get
+        Set(value As Double)
+            _Factura_Exonera_Porcentaje = value
+        End Set
+    End Property
+    Public Property Exonera_Registro_Fecha() As Date
+        Get
+            Return _Factura_Exonera_Fecha
+        End Get
+        Set(value As Date)
+            _Factura_Exonera_Fecha = value
+        End Set
+    End Property
+    Public Property Exonera_NumDoc() As String
+        Get
+            Return _Factura_Exonera_NumDoc
+        End Get
+        Set(value As String)
+            _Factura_Exonera_NumDoc = value
+        End Set
+    End Property
+    Public Property Exonera_Nombre() As String
+        Get
+            Return _Factura_Exonera_Nombre
+        End Get
+        Set(value As String)
+            _Factura_Exonera_Nombre = value
+        End Set
+    End Property
 End Class
 
 ''' <summary>

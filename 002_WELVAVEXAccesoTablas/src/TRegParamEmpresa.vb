@@ -163,6 +163,8 @@ Namespace WELVAVEX.AccesoTablas
         Protected _Compra_Dirigida_Auditar As Boolean
         ''' <summary> Crear orden de compra automatico cuando se ejecute la compra dirigida (sobre todo los proveedores externos) </summary>
         Protected _Compra_Dirigida_Crea_Orden_Local As Boolean
+        ''' <summary> Aplicar una orden local modifica la compra dirigida de la que viene </summary>
+        Protected _Maestro_Compra_Dirigida As Boolean
 
         ''' <summary> Valida antes de grabar las facturas que los totales del documento con el galonaje </summary>
         Private _Validar_Totales_Factura_Proveedor As Boolean
@@ -1243,6 +1245,15 @@ Namespace WELVAVEX.AccesoTablas
             End Set
         End Property
 
+        Public Property Maestro_Compra_Dirigida() As Boolean
+            Get
+                Return _Maestro_Compra_Dirigida
+            End Get
+            Set(ByVal Value As Boolean)
+                _Maestro_Compra_Dirigida = Value
+            End Set
+        End Property
+
         Public Property Validar_Totales_Factura_Proveedor() As Boolean
             Get
                 Return _Validar_Totales_Factura_Proveedor
@@ -1782,5 +1793,11 @@ Namespace WELVAVEX.AccesoTablas
             End Set
         End Property
 
+        ' The WhatsApp campaign settings part 020 (TEnvioWhatsApp) sends invoices with.
+        Public Property URL_WA As String = ""
+        Public Property Token_WA As String = ""
+        Public Property WV_Server_WA As String = ""
+        Public Property Tipo_Campana_WA As String = ""
+        Public Property Id_Campana_WA As String = ""
     End Class
 End Namespace

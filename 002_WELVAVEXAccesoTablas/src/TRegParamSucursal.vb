@@ -1885,5 +1885,7 @@ Public Class TRegParamSucursal
         End Set
     End Property
 
+    ' Part 020: the inventory movement type for layaway transfers.
+    Public Property Mov_Inv_Default_Aptado As Integer
 End Class
 End Namespace

@@ -559,5 +559,8 @@ Public Class TRegPreventa
         _Preventa_Exonera_Fecha = New DateTime(1900, 1, 1)
         _Preventa_Exonera_Porcentaje = 0
     End Sub
+    ' Withholding and perception amounts part 020 reads into the pre-sale.
+    Public Property Monto_Retencion As Double
+    Public Property Monto_Percepcion As Double
 End Class
 End Namespace

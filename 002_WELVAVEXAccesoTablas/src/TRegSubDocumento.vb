@@ -36,6 +36,12 @@ Public Class TRegSubDocumento
         Devolver_Bod_Origen = 1
         Devolver_Bod_Danado = 2
         Movimiento_Salida = 3
+        ' Other names part 020 uses: a return or credit note brings goods back; a loan or order
+        ' takes them out.
+        Devolución = Devolver_Bod_Origen
+        Comportamiento_NotaCredito = Devolver_Bod_Origen
+        Préstamo = Movimiento_Salida
+        Comportamiento_Pedido = Movimiento_Salida
     End Enum
 
     Public Property Emp_Id As Integer

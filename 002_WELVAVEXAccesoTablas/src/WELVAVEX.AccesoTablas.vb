@@ -24,6 +24,8 @@ Public Enum TipoDescuento
     Cliente = 4
     Documento = 5
     TipoTarjeta = 6
+    ' Part 020: a discount given as a percentage (the insurer's discount on an article).
+    DescPorcentaje = 7
 End Enum
 Public Enum TTipo_Pedido
     Sucursal = 0
@@ -54,6 +56,10 @@ Public Enum TTipoDoc
     Recibo_Anulado = 13
     ''' <summary>A spare-parts sale, listed together with Factura in the SAP invoice staging (part 006).</summary>
     Repuesto = 14
+    ' Documents part 025 lists beside the invoice lines (register opening and close, workshop intake).
+    Apertura_Caja = 15
+    Cierre_Caja = 16
+    Ingreso_Taller = 17
     ' Other names the callers use for the members above.
     ReciboCC = Recibo
     ReciboCAJ = Recibo
@@ -69,6 +75,35 @@ Public Enum TTipoDoc
     Contado = Factura_Contado
     Venta_Contado = Factura_Contado
     Credito = Factura_Credito
+    ' Document types part 020 (Facturacion) uses that stand for no member above: a sale on a
+    ' register ticket, a return to a final consumer, a tax-exempt invoice, an external
+    ' delivery note, an electronic invoice issued in contingency, and a pre-sale.
+    Ticket = 18
+    FacturaDevolucionConsumidorFinal = 19
+    Factura_Exenta = 20
+    REMISION_EXTERNA = 21
+    FacturaElectronica_Contingencia = 22
+    Preventa = 23
+    ' Other names part 020 uses for the members above.
+    _FACTURA = Factura_Contado
+    Facturas = Factura_Contado
+    Facturas_Cash = Factura_Contado
+    FACTURA_MOSTRADOR = Factura_Contado
+    FacturaElectronica = Factura_Contado
+    FACTURA_CAJA = Ticket
+    Ticket_Facturacion = Ticket
+    FacturaDePV = Ticket
+    _DEVOLUCION = Devolucion
+    FacturaDevolucion = Devolucion
+    Devolucion_Efectivo = Devolucion
+    NotaDevolucion = Devolucion
+    Devolucion_Mercancia = Nota_Credito
+    NotaCreditoFiscal = Nota_Credito
+    _APARTADO = Apartado
+    Tk_Apartado = Apartado
+    Nota = Apartado
+    Nota_Pedido = Apartado
+    Tk_Recibo = Recibo
 End Enum
 
 Public Enum tipoFactura
@@ -105,6 +140,28 @@ Public Enum TTipoInterfaz
     Movex
     SyspacBusiness
     QuickBooksOnline
+    ' Financial interfaces part 025 (TDepositoRetiro) sends no deposits to.
+    AxCapital
+    Otros
+    ' Financial interfaces part 020 (TFactura, TDevolucion) tests for.
+    WeldaRel
+    Automatica
+End Enum
+
+''' <summary>
+''' Mov_Tipo_Ajuste of an inventory movement (the numbers part 025's TTipoAjusteInventario holds):
+''' 1 stock adjustment, 2 cost adjustment, 3 transfer, 4 production.
+''' </summary>
+Public Enum TTipoAjusteMov
+    Inventario = 1
+    Costo = 2
+    Traslado = 3
+    Produccion = 4
+    ' Names part 020 uses: goods taken back into a warehouse or a dispatch received move as a
+    ' transfer; goods taken out as a stock adjustment.
+    Cambio = Traslado
+    Ajuste_Despacho_Recibido = Traslado
+    Salida = Inventario
 End Enum
 
 ''' <summary>
@@ -637,6 +694,8 @@ Public Enum TTipoRecibo
     ' Other names the callers use for the members above.
     CuentasXCobrar = CuentasPorCobrar
     TipoCredito = Credito
+    ' Part 020: the receipt that opens a register.
+    APERTURA_CAJA = 6
 End Enum
 
 ''' <summary>
@@ -678,6 +737,11 @@ Public Enum TTipo_Operacion
     Costo_Promedio_Sucursal = SoloCostoExistencias
     Costo_Promedio_M = SoloCostoExistencias
     Entrada_Costo = SoloRecepcionConCostos
+    ' Names part 020 uses: an entry, a return that brings back stock and cost, and a return that
+    ' brings back stock only.
+    kEntrada = SoloExistencias
+    DevolucionIngresoInventario = SoloCostoExistencias
+    DevolucionIngresoExistencia = SoloExistencias
 End Enum
 
 Public Enum TTipo_transito

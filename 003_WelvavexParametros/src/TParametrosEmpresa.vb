@@ -112,6 +112,7 @@ Public Class TParametrosEmpresa
     Const pg_Dias_Mostrar_Web_HH_Boleta As String = "Dias_Mostrar_Web_HH_Boleta"
     Const pg_Compra_Dirigida_Auditar As String = "Compra_Dirigida_Auditar"
     Const pg_Compra_Dirigida_Crea_Orden_Local As String = "Compra_Dirigida_Crea_Orden_Local"
+    Const pg_Maestro_Compra_Dirigida As String = "Maestro_Compra_Dirigida"
     Const pg_Validar_Totales_Factura_Proveedor As String = "Validar_Totales_Factura_Proveedor"
     Const pg_Estado_Prefactura_Movil As String = "Estado_Prefactura_Movil"
     Const pg_Num_Resolucion_Sistema As String = "Num_Resolucion_Sistema"
@@ -380,6 +381,7 @@ Public Class TParametrosEmpresa
 
             Save(Q1, pg_Compra_Dirigida_Auditar, CStr(IIf(_Param.Compra_Dirigida_Auditar = True, Valor_Boolean_True, Valor_Boolean_False)))
             Save(Q1, pg_Compra_Dirigida_Crea_Orden_Local, CStr(IIf(_Param.Compra_Dirigida_Crea_Orden_Local = True, Valor_Boolean_True, Valor_Boolean_False)))
+            Save(Q1, pg_Maestro_Compra_Dirigida, CStr(IIf(_Param.Maestro_Compra_Dirigida = True, Valor_Boolean_True, Valor_Boolean_False)))
 
             Save(Q1, pg_Estado_Prefactura_Movil, _Param.Estado_Prefactura_Movil)
 
@@ -915,6 +917,8 @@ Public Class TParametrosEmpresa
                         _Param.Compra_Dirigida_Auditar = IIf(row("Parametro_Valor") = Valor_Boolean_True, True, False)
                     Case pg_Compra_Dirigida_Crea_Orden_Local
                         _Param.Compra_Dirigida_Crea_Orden_Local = IIf(row("Parametro_Valor") = Valor_Boolean_True, True, False)
+                    Case pg_Maestro_Compra_Dirigida
+                        _Param.Maestro_Compra_Dirigida = IIf(row("Parametro_Valor") = Valor_Boolean_True, True, False)
 
                     Case pg_Estado_Prefactura_Movil
                         _Param.Estado_Prefactura_Movil = row("Parametro_Valor")

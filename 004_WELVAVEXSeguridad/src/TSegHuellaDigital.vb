@@ -16,6 +16,17 @@ Namespace WELVAVEX.Seguridad
 
         Private _HandleToInt32 As Int32
 
+        ''' <summary>Whose fingerprints Valida_Huella compares: 0 reads Nombre/Login, others Identificador/Id.</summary>
+        Public Enum TTipoControles
+            Usuario = 0
+            Empleado = 1
+        End Enum
+
+        Public Enum TipoMano
+            izquierda = 0
+            derecha = 1
+        End Enum
+
 
         Private _NBioAPI As NITGEN.SDK.NBioBSP.NBioAPI
         Private _IndexSearch As NITGEN.SDK.NBioBSP.NBioAPI.IndexSearch

@@ -134,8 +134,6 @@ Partial Public Class TSegUsuario
             LoginLicencia = ValidaLicencia(pEmp_id, pSuc_id, pModulo_Id, pMaskAddress)
             If LoginLicencia Then
                 LoginLicencia = Login(pModulo_Id, pEmp_id, pSuc_id)
-            Else
-                LoginLicencia = True
             End If
 
         Catch ex As Exception

@@ -367,7 +367,8 @@ Public Class TStandarQuery : Inherits TSql
         _WhereAND.Add(New TWhere(Valor1, Comparacion, Valor2, Valor3))
     End Sub
 
-    Public Overridable Overloads Sub WhereOR(ByVal Valor1 As TExpSimples, ByVal Comparacion As OperadoresFiltros, ByVal Valor2 As TExpSimples)
+    ''' <summary>A left-out operator means Igual, as in Where.</summary>
+    Public Overridable Overloads Sub WhereOR(ByVal Valor1 As TExpSimples, Optional ByVal Comparacion As OperadoresFiltros = OperadoresFiltros.Igual, Optional ByVal Valor2 As TExpSimples = Nothing)
         _WhereOR.Add(New TWhereOR(Valor1, Comparacion, Valor2))
     End Sub
     Public Overridable Overloads Sub WhereOR(ByVal Valor1 As TWhere, ByVal Valor2 As TWhere)

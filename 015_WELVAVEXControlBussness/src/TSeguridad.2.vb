@@ -92,7 +92,7 @@ Partial Public Class TSeguridad
                 _Pais = _ParamSeg.Col.Pais
             End If
 
-            If obj.List_ConPermisos_x_Usuario_Sin_Rol(pModulo_Id, pUsuario_Id, _Pais) Then
+            If obj.List_ConPermisos_x_Usuario_Sin_Rol(pModulo_Id, pUsuario_Id) Then
                 ds = obj.Data
             Else
                 ds = GenereDSError(obj.MSG_Error)

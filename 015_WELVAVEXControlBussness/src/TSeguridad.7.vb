@@ -73,7 +73,7 @@ Partial Public Class TSeguridad
         If ValidarConexion(pConexion) Then
             Dim Tabla As New TSegUsuario(_Transaccion.Conexion)
             Tabla.Col = pDatos
-            If Not Tabla.ModifyFingerPrint() Then
+            If Not Tabla.ModifyFingerPrint(pDatos.Usuario_Id_Actualiza) Then
                 sError = Tabla.MSG_Error
             End If
         Else

@@ -403,7 +403,7 @@ Partial Public Class TSeguridad
             If objParamSeg.ListKey Then
                 Pais = objParamSeg.Col.Pais
             End If
-            If objDatos.List_ConPermisos_x_Rol(pModulo_Id, pRol_Padre, pRol_Id, Pais) Then
+            If objDatos.List_ConPermisos_x_Rol(pModulo_Id, pRol_Padre, pRol_Id) Then
                 Seg_Menu_List_ConPermisos_x_Rol = objDatos.Data
             Else
                 Seg_Menu_List_ConPermisos_x_Rol = GenereDSError(objDatos.MSG_Error)
@@ -426,7 +426,7 @@ Partial Public Class TSeguridad
             If objParamSeg.ListKey Then
                 Pais = objParamSeg.Col.Pais
             End If
-            If objDatos.List_ConPermisos_x_Rol_Opciones(pModulo_Id, pRol_Padre, pRol_Id, Pais) Then
+            If objDatos.List_ConPermisos_x_Rol_Opciones(pModulo_Id, pRol_Padre, pRol_Id) Then
                 Seg_Menu_Opciones_List_x_Rol = objDatos.Data
             Else
                 Seg_Menu_Opciones_List_x_Rol = GenereDSError(objDatos.MSG_Error)
@@ -470,7 +470,7 @@ Partial Public Class TSeguridad
             If objParamSegu.ListKey Then
                 Pais = objParamSegu.Col.Pais
             End If
-            If objDatos.List_ConPermisos_x_Usuario_Sin_Rol(pModulo_Id, pUsuario_Id, Pais) Then
+            If objDatos.List_ConPermisos_x_Usuario_Sin_Rol(pModulo_Id, pUsuario_Id) Then
                 Seg_Menu_List_ConPermisos_x_Usuario_Sin_Rol = objDatos.Data
             Else
                 Seg_Menu_List_ConPermisos_x_Usuario_Sin_Rol = GenereDSError(objDatos.MSG_Error)

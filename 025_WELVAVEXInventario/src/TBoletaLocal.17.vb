@@ -38,10 +38,10 @@ Partial Public Class TBoletaLocal
             Qr.Selected(New TIsNull(New TSum(CaseImp), New TValue(0), "ImpuestoBon"))
 
             Qr.From(New TFrom("Boleta_Local_Detalle", True))
-            Qr.Where(New TField("Emp_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Emp_Id))
-            Qr.Where(New TField("Suc_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Suc_Id))
-            Qr.Where(New TField("Bodega_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Bodega_Id))
-            Qr.Where(New TField("Boleta_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Boleta_Id))
+            Qr.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Qr.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            Qr.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Bodega_Id))
+            Qr.Where(New TField("Boleta_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Boleta_Id))
 
             If Qr.Open AndAlso Qr.RowCount > 0 Then
                 Up.Table = "Boleta_Local_Encabezado"
@@ -62,10 +62,10 @@ Partial Public Class TBoletaLocal
 
                 ' These keys are the same four used to sum the lines, so the header only takes
                 ' totals from its own detail.
-                Up.Where(New TField("Emp_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Emp_Id))
-                Up.Where(New TField("Suc_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Suc_Id))
-                Up.Where(New TField("Bodega_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Bodega_Id))
-                Up.Where(New TField("Boleta_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Boleta_Id))
+                Up.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                Up.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+                Up.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Bodega_Id))
+                Up.Where(New TField("Boleta_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Boleta_Id))
             End If
 
             If Up.Execute Then
@@ -113,21 +113,21 @@ Partial Public Class TBoletaLocal
             Dim Up As New TUpdate(Me._Transaccion.Conexion)
             Up.Table = "INV_Conteo_Entrada_Encabezado"
             Up.SetValue("Documento_Aplica_Conteo", New TValue(Me._Cols.Boleta_Id))
-            Up.Where(New TField("Emp_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Emp_Id))
-            Up.Where(New TField("Suc_Id"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Suc_Id))
+            Up.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Up.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
 
             ' A pedido id takes precedence: counts are matched by the pedido and the count type is
             ' forced to 1. Otherwise they are matched by the order id with the given pTipo.
             If _Pedido_Id > 0 Then
-                Up.Where(New TField("conteo_documento"), Comunicacion.Operadores.Igual, New TValue(_Pedido_Id))
+                Up.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Pedido_Id))
 
                 pTipo = 1
             Else
-                Up.Where(New TField("conteo_documento"), Comunicacion.Operadores.Igual, New TValue(Me._Cols.Orden_Id))
+                Up.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(Me._Cols.Orden_Id))
             End If
-            Up.Where(New TField("Conteo_Tipo"), Comunicacion.Operadores.Igual, New TValue(pTipo))
+            Up.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
             ' Only the counts named in the "Conteos" table are updated.
-            Up.Where(New TField("", "conteo_id"), Comunicacion.Operadores.Dentro_de, New TConjunto(w_ids))
+            Up.Where(New TField("", "conteo_id"), OperadoresFiltros.Dentro_de, New TConjunto(w_ids))
 
             If Up.Execute Then
                 Return True

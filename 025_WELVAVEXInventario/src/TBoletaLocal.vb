@@ -428,10 +428,10 @@ Partial Public Class TBoletaLocal
             ' sequence.
             Dim lConteos_Commits As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             lConteos_Commits.Table = "Boleta_Local_Encabezado"
-            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
-            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Bodega_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Bodega_Id))
-            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Boleta_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Boleta_Id))
+            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Bodega_Id))
+            lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Boleta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Boleta_Id))
 
             If Not lConteos_Commits.Execute Then
                 Throw New Exception(_MsgError)
@@ -473,20 +473,20 @@ Partial Public Class TBoletaLocal
                 ' Setting Documento_Aplica_Conteo to 0 frees the counts so another document can
                 ' apply them.
                 lConteos.SetValue("Documento_Aplica_Conteo", New WELVAVEX.AccesoDatos.TValue(0))
-                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
-                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Conteo_Tipo"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Conteo_Tipo))
+                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+                lConteos.Where(New WELVAVEX.AccesoDatos.TField("Conteo_Tipo"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Conteo_Tipo))
 
                 ' When Conteo_Documento is zero, Orden_Id is used as the count document instead.
                 If _Cols.Conteo_Documento <> 0 Then
-                    lConteos.Where(New WELVAVEX.AccesoDatos.TField("conteo_documento"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Conteo_Documento))
+                    lConteos.Where(New WELVAVEX.AccesoDatos.TField("conteo_documento"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Conteo_Documento))
                 Else
-                    lConteos.Where(New WELVAVEX.AccesoDatos.TField("conteo_documento"), WELVAVEX.AccesoDatos.Constantes.Operadores.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Orden_Id))
+                    lConteos.Where(New WELVAVEX.AccesoDatos.TField("conteo_documento"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Orden_Id))
                 End If
 
                 ' The update is limited to the ids collected above, so counts of the same type and
                 ' document that were not loaded stay as they are.
-                lConteos.Where(New AccesoDatos.TField("", "conteo_id"), WELVAVEX.AccesoDatos.Constantes.Operadores.EnLista, New AccesoDatos.TConjunto(lsValores))
+                lConteos.Where(New AccesoDatos.TField("", "conteo_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.EnLista, New AccesoDatos.TConjunto(lsValores))
 
                 If Not lConteos.Execute Then
                     MENSAJES.Metodos.Save_Msg(Me, lConteos.MSG_Error, "INV_Conteo_Entrada_Encabezado")
@@ -522,20 +522,20 @@ Partial Public Class TBoletaLocal
             lQuery.Selected(New AccesoDatos.TField("A", "Conteo_Id"))
             lQuery.From(New AccesoDatos.TFrom("INV_Conteo_Entrada_Encabezado", "A", True))
 
-            lQuery.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-            lQuery.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+            lQuery.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+            lQuery.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
 
             ' When Conteo_Documento is nonzero this filter uses Pedido_Id; when it is zero it uses
             ' Orden_Id.
             If _Cols.Conteo_Documento <> 0 Then
-                lQuery.Where(New AccesoDatos.TField("A", "Conteo_Documento"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
+                lQuery.Where(New AccesoDatos.TField("A", "Conteo_Documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
             Else
-                lQuery.Where(New AccesoDatos.TField("A", "Conteo_Documento"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                lQuery.Where(New AccesoDatos.TField("A", "Conteo_Documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
             End If
 
-            lQuery.Where(New AccesoDatos.TField("A", "Conteo_Estado"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue("AP"))
-            lQuery.Where(New AccesoDatos.TField("A", "Conteo_Tipo"), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(pTipo))
-            lQuery.Where(New AccesoDatos.TField("A", "Documento_Aplica_Conteo "), AccesoDatos.Constantes.Operadores.Igual, New AccesoDatos.TValue(_Cols.Boleta_Id))
+            lQuery.Where(New AccesoDatos.TField("A", "Conteo_Estado"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("AP"))
+            lQuery.Where(New AccesoDatos.TField("A", "Conteo_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pTipo))
+            lQuery.Where(New AccesoDatos.TField("A", "Documento_Aplica_Conteo "), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Boleta_Id))
 
             If lQuery.Open Then
 

@@ -139,18 +139,18 @@ Partial Public Class TConteoProducto
 
 
                             Dim wSql2 As New TQuery(_Transaccion.Conexion)
-                            wSql2.Selected(New TField("A", "_id"))
-                            wSql2.Selected(New TField("A", "_Estado", "Estado"))
+                            wSql2.Selected(New TField("A", "SubConteo_id"))
+                            wSql2.Selected(New TField("A", "SubConteo_Estado", "Estado"))
                             ' A constant Tipo_TF column keeps the same column name that callers
                             ' read in the detail result.
                             wSql2.Selected(New TValue(CInt(TipoTF_Conteo.CONTEO_TF_A_FISICO), "Tipo_TF"))
-                            wSql2.From(New TFrom("INV__Encabezado", "A", True))
+                            wSql2.From(New TFrom("INV_SubConteo_Encabezado", "A", True))
                             wSql2.Where(New TField("A", "Emp_id"), Filtros.Igual, New TValue(_Cols.Emp_id))
                             wSql2.Where(New TField("A", "Suc_id"), Filtros.Igual, New TValue(_Cols.Suc_id))
                             wSql2.Where(New TField("A", "Bodega_id"), Filtros.Igual, New TValue(_Cols.Bodega_id))
                             wSql2.Where(New TField("A", "Conteo_Tipo"), Filtros.Igual, New TValue(_Cols.Tipo))
                             wSql2.Where(New TField("A", "Conteo_id"), Filtros.Igual, New TValue(_Cols.Conteo_id))
-                            wSql2.Where(New TField("A", "_Usuario"), Filtros.Igual, New TValue(pUsuario_id))
+                            wSql2.Where(New TField("A", "SubConteo_Usuario"), Filtros.Igual, New TValue(pUsuario_id))
                             If wSql2.Open Then
                                 ' The table is added whether or not the user filter matches, so
                                 ' success always leaves one table.

@@ -1367,7 +1367,7 @@ Public Class TDepositoRetiro
 			End If
 
 			'2. Validamos que el encargado este activo
-			Dim oEncargado As New Ld.Catalogos.TDepositoEncargado(_Transaccion.Conexion)
+			Dim oEncargado As New WELVAVEX.Catalogos.TDepositoEncargado(_Transaccion.Conexion)
 			oEncargado.Col.Emp_Id = _Cols.Emp_Id
 			oEncargado.Col.Encargado_Id = _Cols.Encargado_Id
 			' Activo is checked only when ListKey returns True.

@@ -2,8 +2,8 @@ Option Explicit On
 
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports LD.Comunicacion
-Imports LD.MENSAJES
+Imports WELVAVEX.Comunicacion
+Imports WELVAVEX.MENSAJES
 Imports System.Collections.Generic
 Partial Public Class TFacturaInv
     Inherits TManagerTable

@@ -41,12 +41,12 @@ Partial Public Class TMovimiento
                     ' The lot row is keyed by the movement's origin branch and warehouse from
                     ' _Cols, not by the destination. Every row matching article and lot number
                     ' gets the new Lote_Cantidad.
-                    QDetalle.Where(New TField("Emp_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Emp_Id))
-                    QDetalle.Where(New TField("Suc_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Suc_Id))
-                    QDetalle.Where(New TField("Bodega_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Bodega_Id))
-                    QDetalle.Where(New TField("Mov_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Mov_Id))
-                    QDetalle.Where(New TField("Articulo_Id"), TFinancieroOperador.Igual, New TValue(_Row.Item("Articulo_Id")))
-                    QDetalle.Where(New TField("Lote_Numero"), TFinancieroOperador.Igual, New TValue(_Row.Item("Lote")))
+                    QDetalle.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    QDetalle.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    QDetalle.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+                    QDetalle.Where(New TField("Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
+                    QDetalle.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row.Item("Articulo_Id")))
+                    QDetalle.Where(New TField("Lote_Numero"), OperadoresFiltros.Igual, New TValue(_Row.Item("Lote")))
 
                     ' The queue arguments are positional. The two zero ids and the 1900-01-01 date
                     ' fill the authorising user, authorisation date, affiliate and sub-document
@@ -175,10 +175,10 @@ Partial Public Class TMovimiento
 
             ' The header is located by the key held in _Cols, so the values in pDr cannot move the
             ' update to another movement.
-            QUpdate.Where(New TField("Emp_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Emp_Id))
-            QUpdate.Where(New TField("Suc_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Suc_Id))
-            QUpdate.Where(New TField("Bodega_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Bodega_Id))
-            QUpdate.Where(New TField("Mov_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Mov_Id))
+            QUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            QUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            QUpdate.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            QUpdate.Where(New TField("Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
 
 
             If QUpdate.Execute Then
@@ -206,10 +206,10 @@ Partial Public Class TMovimiento
             QUpdate.SetValue("Mov_Fecha_Recibido", New TValue(Now))
             QUpdate.SetValue("Mov_Estado", New TValue(pDr.Item("Mov_Estado")))
             QUpdate.SetValue("Mov_Usuario_Recibe", New TValue(pDr.Item("Mov_Usuario_Recibe")))
-            QUpdate.Where(New TField("Emp_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Emp_Id))
-            QUpdate.Where(New TField("Suc_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Suc_Id))
-            QUpdate.Where(New TField("Bodega_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Bodega_Id))
-            QUpdate.Where(New TField("Mov_Id"), TFinancieroOperador.Igual, New TValue(_Cols.Mov_Id))
+            QUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            QUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            QUpdate.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            QUpdate.Where(New TField("Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
 
             If QUpdate.Execute Then
                 Return True

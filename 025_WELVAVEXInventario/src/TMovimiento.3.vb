@@ -278,7 +278,7 @@ Partial Public Class TMovimiento
                     ' Only the HN country format with Genera_CAI on the origin branch
                     ' activates a resolution. Other countries skip this step.
                     Select Case ParamEmpresa.Param.Formato_Pais
-                        Case ListaPaises.HN
+                        Case TFormatoPais.Honduras
                             'Si la sucursal genera esta opcion debera generar el CAI
                             If ParamSucursal.Param.Genera_CAI = True Then
 

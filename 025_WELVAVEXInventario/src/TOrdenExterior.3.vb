@@ -365,7 +365,7 @@ Partial Public Class TOrdenExterior
                         ISuc.ListKey()
 
                         Dim IProv As New WELVAVEX.Catalogos.TProveedor(Me._Transaccion.Conexion)
-                        IProv.Col.Emp_Id = pParam.Empresa()
+                        IProv.Col.Emp_Id = pParam.Empresa
                         IProv.Col.Prov_Id = pParam.Proveedor
                         IProv.ListKey()
 

@@ -164,7 +164,7 @@ Partial Public Class TOrdenExterior
                         Dim vPosicion As Integer = vFilaHtml.Item("Posicion")
 
                         Select Case vSeccion
-                            Case TSeccionEmail.Titulo
+                            Case TSeccion_Email.Titulo
                                 If vFilaHtml.Item("Etiquetas") <> "" Then
                                     ' Several tags can share one row, separated by "|". Tags the
                                     ' Select does not list stay in the HTML unchanged.
@@ -241,7 +241,7 @@ Partial Public Class TOrdenExterior
                                 ' Fragments are joined with a carriage return only.
                                 vBody = vBody + vDef + vbCr
 
-                            Case TSeccionEmail.Detalle
+                            Case TSeccion_Email.Detalle
                                 Dim vHtml As String = vDef
                                 ' Only the three listed positions produce output in the detail
                                 ' section. Rows with any other position are dropped.
@@ -280,7 +280,7 @@ Partial Public Class TOrdenExterior
                                         Next
                                 End Select
 
-                            Case TSeccionEmail.Pie
+                            Case TSeccion_Email.Pie
                                 vBody = vBody + vDef + vbCr
                         End Select
 

@@ -43,21 +43,21 @@ Partial Public Class TOrdenLocal
                 Tb_Temp.Selected(New WELVAVEX.AccesoDatos.TField("Conteo_Documento"))
                 Tb_Temp.Selected(New WELVAVEX.AccesoDatos.TSum(New WELVAVEX.AccesoDatos.TField("Detalle_Cantidad_Conteo"), "Detalle_Cantidad_Conteo"))
                 Tb_Temp.From(New WELVAVEX.AccesoDatos.TFrom("INV_Conteo_Entrada_Detalle", True))
-                Tb_Temp.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                Tb_Temp.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                Tb_Temp.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Tipo))
+                Tb_Temp.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                Tb_Temp.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                Tb_Temp.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Tipo))
                 ' Count lines whose Detalle_Estado is "BO" are left out of the sums.
-                Tb_Temp.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.Diccionario.Operador.Distinto, New AccesoDatos.TValue("BO"))
+                Tb_Temp.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Distinto, New AccesoDatos.TValue("BO"))
                 ' The document is Pedido_Id when it is positive and Orden_Id otherwise. The same
                 ' choice is made for Tb_Detalle_Conteo and for the name lookup in Tb_Detalle, and
                 ' all three must stay in step.
                 If _Cols.Pedido_Id > 0 Then
-                    Tb_Temp.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
+                    Tb_Temp.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
                 Else
-                    Tb_Temp.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                    Tb_Temp.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 End If
                 ' Only counts whose ids are not in the Conteos table are summed.
-                Tb_Temp.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.Diccionario.Operador.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
+                Tb_Temp.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
                 ' Emp, Suc and document are fixed by the filters above. Grouping therefore leaves
                 ' one row per article, and the join on Articulo_Id adds at most one count row to
                 ' each order line.
@@ -68,40 +68,40 @@ Partial Public Class TOrdenLocal
                 ' Inner join, so order lines with no counted sum are dropped from this half of the
                 ' union.
                 Dim join_Temp As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, Tb_Temp, "B")
-                join_Temp.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Articulo_id"))
+                join_Temp.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
                 ' These joins are applied to the outer query, whose derived table is aliased
                 ' "temp". There B means Articulo, while inside the subqueries B is the counted
                 ' sum.
                 Dim Join_Detalle_fisico As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo", "B", True)
-                Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Emp_Id"))
-                Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Articulo_id"))
+                Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
 
                 ' Casa is joined on B.Casa_Id, so it has to be added to the FROM after the
                 ' Articulo join that defines B.
                 Dim Join_Casa As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Casa", "F", True)
-                Join_Casa.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("F", "Emp_Id"))
-                Join_Casa.Where(New AccesoDatos.TField("B", "Casa_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("F", "Casa_Id"))
+                Join_Casa.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Emp_Id"))
+                Join_Casa.Where(New AccesoDatos.TField("B", "Casa_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Casa_Id"))
 
                 ' The inner join drops every article that has no row for this order's agency and
                 ' supplier.
                 Dim Det_Proveedor As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo_X_Proveedor_Agencia", "C", True)
-                Det_Proveedor.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("C", "Emp_Id"))
-                Det_Proveedor.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("C", "Articulo_id"))
+                Det_Proveedor.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
+                Det_Proveedor.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Articulo_id"))
                 ' Agencia_Id and Prov_Id come from the first row of Encabezado, which must already
                 ' be loaded with at least one row. Otherwise the lookup throws and the method
                 ' returns False. The values are wrapped in TField, the wrapper used for column
                 ' names, not TValue.
-                Det_Proveedor.Where(New AccesoDatos.TField("C", "Agencia_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id"))))
-                Det_Proveedor.Where(New AccesoDatos.TField("C", "Prov_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"))))
+                Det_Proveedor.Where(New AccesoDatos.TField("C", "Agencia_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id"))))
+                Det_Proveedor.Where(New AccesoDatos.TField("C", "Prov_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"))))
 
 
                 ' The inner join drops articles that have no Articulo_X_Bodega row for
                 ' _Cols.Bodega_Id in this branch.
                 Dim Bodega_Art As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo_X_Bodega", "E", True)
-                Bodega_Art.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("E", "Emp_Id"))
-                Bodega_Art.Where(New AccesoDatos.TField("temp", "Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("E", "Suc_Id"))
-                Bodega_Art.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("E", "Articulo_Id"))
-                Bodega_Art.Where(New AccesoDatos.TField("E", "Bodega_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Bodega_Id))
+                Bodega_Art.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
+                Bodega_Art.Where(New AccesoDatos.TField("temp", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Suc_Id"))
+                Bodega_Art.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Articulo_Id"))
+                Bodega_Art.Where(New AccesoDatos.TField("E", "Bodega_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Bodega_Id))
 
                 ' Order lines that were counted, first half of the union. Its column list sets the
                 ' order and names that Tb_Conte_No has to match position by position.
@@ -149,9 +149,9 @@ Partial Public Class TOrdenLocal
                 Tb_Detalle_OL.Selected(New WELVAVEX.AccesoDatos.TValue("''", "Articulo_Nombre"))
                 Tb_Detalle_OL.From(New WELVAVEX.AccesoDatos.TFrom("Orden_Local_Detalle", "A", True))
                 Tb_Detalle_OL.From(join_Temp)
-                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                Tb_Detalle_OL.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 ' Same sum as Tb_Temp with the same filters. It also carries a name column so the
                 ' union halves line up.
                 Dim Tb_Detalle_Conteo As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -164,25 +164,25 @@ Partial Public Class TOrdenLocal
                 ' supplies.
                 Tb_Detalle_Conteo.Selected(New WELVAVEX.AccesoDatos.TValue("'no definido'", "Articulo_Nombre"))
                 Tb_Detalle_Conteo.From(New WELVAVEX.AccesoDatos.TFrom("INV_Conteo_Entrada_Detalle", True))
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Tipo))
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.Diccionario.Operador.Distinto, New AccesoDatos.TValue("BO"))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Tipo))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Distinto, New AccesoDatos.TValue("BO"))
                 If _Cols.Pedido_Id > 0 Then
-                    Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
+                    Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
                 Else
-                    Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                    Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 End If
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.Diccionario.Operador.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
                 Tb_Detalle_Conteo.GroupBy("", "Emp_Id")
                 Tb_Detalle_Conteo.GroupBy("", "Suc_id")
                 Tb_Detalle_Conteo.GroupBy("", "Articulo_Id")
                 Tb_Detalle_Conteo.GroupBy("", "Conteo_Documento")
                 Dim join_Detalle_Conteo As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.leftjoin, Tb_Detalle_Conteo, "B")
-                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Articulo_id"))
-                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
+                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 ' The values are positional and fill the columns of Tb_Detalle_OL in order.
                 ' Adding, removing or moving a column in either query shifts every column after
                 ' it.
@@ -240,7 +240,7 @@ Partial Public Class TOrdenLocal
                 Tb_Conte_No.Selected(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Nombre"))
                 Tb_Conte_No.From(New WELVAVEX.AccesoDatos.TFrom("Orden_Local_Detalle", "A", True))
                 Tb_Conte_No.From(join_Detalle_Conteo)
-                Tb_Conte_No.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.Diccionario.Operador.Puntero, Nothing)
+                Tb_Conte_No.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Es_Nulo, Nothing)
                 ' A SQL union matches the two selects by position and takes the column names from
                 ' the first one, Tb_Detalle_OL.
                 Dim un As New WELVAVEX.AccesoDatos.TUnion(_Transaccion.Conexion)
@@ -418,23 +418,23 @@ Partial Public Class TOrdenLocal
                 Tb_Detalle.From(New WELVAVEX.AccesoDatos.TFrom("Articulo_X_Proveedor_Agencia", "C", True))
                 Tb_Detalle.From(New WELVAVEX.AccesoDatos.TFrom("Articulo_X_Bodega", "E", True))
                 Tb_Detalle.From(New WELVAVEX.AccesoDatos.TFrom("Casa", "F", True))
-                Tb_Detalle.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                Tb_Detalle.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                Tb_Detalle.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
-                Tb_Detalle.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Emp_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Emp_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("C", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                Tb_Detalle.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                Tb_Detalle.Where(New AccesoDatos.TField("A", "Orden_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
+                Tb_Detalle.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("C", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
                 ' The header's first row gives the agency and supplier here too, so Encabezado
                 ' must be loaded before this method runs.
-                Tb_Detalle.Where(New AccesoDatos.TField("C", "Agencia_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id"))))
-                Tb_Detalle.Where(New AccesoDatos.TField("C", "Prov_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"))))
-                Tb_Detalle.Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Emp_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("E", "Suc_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Suc_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("E", "Bodega_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TValue(_Cols.Bodega_Id))
-                Tb_Detalle.Where(New AccesoDatos.TField("E", "Articulo_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Emp_Id"))
-                Tb_Detalle.Where(New AccesoDatos.TField("F", "Casa_Id"), AccesoDatos.Diccionario.Operador.Igual, New AccesoDatos.TField("B", "Casa_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("C", "Agencia_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id"))))
+                Tb_Detalle.Where(New AccesoDatos.TField("C", "Prov_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(CStr(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"))))
+                Tb_Detalle.Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("E", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Suc_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("E", "Bodega_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Bodega_Id))
+                Tb_Detalle.Where(New AccesoDatos.TField("E", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Articulo_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                Tb_Detalle.Where(New AccesoDatos.TField("F", "Casa_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Casa_Id"))
 
 
                 If Tb_Detalle.Open Then

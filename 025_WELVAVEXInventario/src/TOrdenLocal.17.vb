@@ -12,7 +12,6 @@ Partial Public Class TOrdenLocal
 #End Region
 #Region "Propiedades"
 
-    Public Property Col As TRegOrdenLocal
 #End Region
 #Region "Metodos Privados"
 
@@ -42,9 +41,9 @@ Partial Public Class TOrdenLocal
             Query.Selected(New TField("A", "CDirigida_Usuario_Aplica"))
 
 
-            Query.Where(New TField("A", "Emp_Id"), Comp.Igual, New TValue(pEmp_Id))
-            Query.Where(New TField("A", "Suc_Id"), Comp.Igual, New TValue(pSuc_Id))
-            Query.Where(New TField("A", "CDirigida_Id"), Comp.Igual, New TValue(pCd_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(pCd_Id))
 
 
             If Query.Open Then
@@ -148,9 +147,9 @@ Partial Public Class TOrdenLocal
             Query.Selected(New TField("A", "Detalle_Bonificacion_Monto"))
             Query.Selected(New TField("A", "Detalle_Existencia"))
 
-            Query.Where(New TField("A", "Emp_Id"), Comp.Igual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Suc_Id"), Comp.Igual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("A", "CDirigida_Id"), Comp.Igual, New TValue(pCd_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(pCd_Id))
 
 
             If Query.Open Then
@@ -237,8 +236,8 @@ Partial Public Class TOrdenLocal
         cQuery.Top = 1
         cQuery.Selected(New TField("A", "Equivalente_Id"))
         cQuery.From(New TFrom("Articulo_Equivalente", "A", True))
-        cQuery.Where(New TField("A", "Emp_Id"), Comp.Igual, New TValue(pEmp_Id))
-        cQuery.Where(New TField("A", "Articulo_Id"), Comp.Igual, New TValue(pArticulo_Id))
+        cQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+        cQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
         cQuery.OrdenBy("A", "Articulo_Fec_Actualizacion", TipoOrden.Desc)
 
         If cQuery.Open Then

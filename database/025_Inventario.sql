@@ -1,0 +1,64 @@
+-- Inventario tables (025_WELVAVEXInventario). SQL Server script; one statement per batch.
+-- Mov_Inventario_Encabezado: the header of an inventory movement (adjustment, cost adjustment,
+-- transfer, production), read by TMovimiento.ListKey/ListMovimiento and rewritten by
+-- Actualizar_Encabezado when the movement is applied.
+CREATE TABLE Mov_Inventario_Encabezado (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Bodega_Id int NOT NULL,
+    Mov_Id int NOT NULL,
+    Tipo_Id int NULL,
+    Usuario_Id int NULL,
+    Suc_Destino int NULL,
+    Bodega_Destino int NULL,
+    Mov_Tipo_Ajuste int NOT NULL,
+    Mov_Fecha datetime NULL,
+    Mov_Fecha_Aplicado datetime NULL,
+    Mov_Fecha_Anulado datetime NULL,
+    Mov_Fecha_Despachado datetime NULL,
+    Mov_Fecha_Impreso datetime NULL,
+    Mov_Fecha_Ingreso datetime NULL,
+    Mov_Fecha_Recibido datetime NULL,
+    Mov_Subtotal float NULL,
+    Mov_Total float NULL,
+    Mov_Precio_Total float NULL,
+    Mov_Subtotal_Dolar float NULL,
+    Mov_Subtotal_Ant_Dolar float NULL,
+    Mov_Comentario varchar(500) NULL,
+    Mov_Estado varchar(2) NOT NULL,
+    Mov_Utilizado bit NULL,
+    Mov_Interbodega bit NULL,
+    Mov_Aplicar_Consignacion bit NULL,
+    Mov_Usuario_Aplica int NULL,
+    Mov_Usuario_Anula int NULL,
+    Mov_Usuario_Recibe int NULL,
+    Mov_Origen varchar(10) NULL,
+    Mov_Numero bigint NULL,
+    Serie_id varchar(20) NULL,
+    Resolucion_id varchar(50) NULL,
+    Resolucion_Fecha datetime NULL,
+    Resolucion_Fec_Vencimiento datetime NULL,
+    Resolucion_Doc_Inicio bigint NULL,
+    Resolucion_Doc_Final bigint NULL,
+    Resolucion_Tipo_Comprobante_FE varchar(10) NULL,
+    Resolucion_Establecimiento int NULL,
+    Resolucion_Punto_Emision int NULL,
+    Mov_Estado_Interfaz varchar(2) NULL,
+    Orden_Id bigint NOT NULL DEFAULT 0,
+    Mov_Calc_Costo_Promedio bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Mov_Id)
+)
+GO
+-- Inv_Cola_Comprometido: the committed-stock queue TColaComprometido.Insert (and the invoicing,
+-- express and CEDI parts) write to: one signed quantity of an article per source document.
+CREATE TABLE Inv_Cola_Comprometido (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Bodega_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Cola_Fecha datetime NOT NULL,
+    Cola_Cantidad float NOT NULL,
+    Documento_Tipo varchar(10) NULL,
+    Documento_Id bigint NULL
+)
+GO
