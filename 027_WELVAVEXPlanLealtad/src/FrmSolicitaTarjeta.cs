@@ -59,7 +59,7 @@ public partial class FrmSolicitaTarjeta : Form
             _Articulos = pArticulos;
             _tarjeta = new TarjetaModel();
 
-            if (_Es_Cupon) lblTitulo.Text = "Cupón"; else if (_Es_Canje) lblTitulo.Text = "Código de Canje"; else lblTitulo.Text = "Tarjeta de Plan de Lealtad";
+            lblTitulo.Text = Text;
             Cambiar_Formato_Pantalla();
             ActiveControl = txtTarjeta;
             ShowDialog();

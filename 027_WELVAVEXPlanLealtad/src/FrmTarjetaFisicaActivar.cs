@@ -134,7 +134,7 @@ namespace WELVAVEX.PlanLealtad
                                 var resultado = new PlanModel();
                                 // The response must have a boolean Exitoso; if it is missing, the
                                 // dynamic access throws and the catch shows the message.
-                                if (!the_json.Exitoso)
+                                if (!(bool)the_json.Exitoso)
                                 {
                                     configuracion.ShowMessage(MensajeTipo.Warning, "Activar Tarjeta", the_json.Mensaje.ToString());
                                     return false;
@@ -203,7 +203,7 @@ namespace WELVAVEX.PlanLealtad
                                 json = reader.ReadToEnd();
                                 dynamic the_json = JsonConvert.DeserializeObject(json);
                                 var resultado = new PlanModel();
-                                if (the_json.Exitoso)
+                                if ((bool)the_json.Exitoso)
                                 {
                                     var planeslist = new System.Collections.Generic.List<PlanesList>();
 

@@ -1,0 +1,12 @@
+-- PlanLealtad tables (027_WELVAVEXPlanLealtad), read from the columns the code inserts, updates and selects.
+-- SQL Server script; one statement per batch.
+-- Monedero_Tarjeta_X_Laboratorio: the laboratories of a wallet card (TMonederoTarjetaXLaboratorio).
+CREATE TABLE Monedero_Tarjeta_X_Laboratorio (
+    Emp_Id int NOT NULL,
+    MonederoTarj_Id varchar(30) NOT NULL,
+    Laboratorio_Id int NOT NULL,
+    MTXL_Tarjeta varchar(30) NULL,
+    MTXL_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, MonederoTarj_Id, Laboratorio_Id)
+)
+GO
