@@ -58,6 +58,8 @@ Public Class ParamFilter
     Public Hasta As Double
 
     Public Verificar_Mayoreo As Boolean
+    ''' <summary>Payroll employee lists (014): True lists gross salaries (TEmpleado.SalBruto).</summary>
+    Public SalBruto As Boolean
     Public Cliente_Mayoreo As Boolean
 
     Public Ruta As Integer

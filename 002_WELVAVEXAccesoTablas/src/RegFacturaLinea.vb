@@ -824,7 +824,7 @@ Public Class TRegFacturaLinea
     ' Article settings part 020 copies into the line.
     Public Property Articulo_Servicio_Externo As Boolean
     Public Property Precio_Maximo_Publico As Double
-    Public Property Descuento_Aseguradora As Double
+    Public Property Descuento_Aseguradora As TRegAseguradoraArticulo
     ' Another name part 020 uses for Articulo_Aplica_Regalia.
     Public Property Aplica_Regalia() As Boolean
         Get

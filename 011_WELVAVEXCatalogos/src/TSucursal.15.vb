@@ -110,4 +110,48 @@ Partial Public Class TSucursal
         End Try
     End Function
 
+    ''' <summary>
+    ''' Returns the branches that hold a sub-order (Exp_Suborden_Encabezado_Par) of one call-center
+    ''' order. Empty list when none, Nothing on error. Called by part 019's picking list.
+    ''' </summary>
+    Public Function Picking_Obtener_Sucursales_X_Orden(pEmp_Id As Integer, pCC_Id As Integer, pOrden_Id As Integer) As List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+        Try
+            Dim mSucursales As New List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+            Dim mQuery As New TQuery(_Transaccion.Conexion)
+
+            mQuery.Distinct = True
+            mQuery.Selected(New TField("A", "Emp_Id", "EmpId"))
+            mQuery.Selected(New TField("A", "Suc_Id", "Id"))
+            mQuery.Selected(New TField("A", "Suc_Nombre", "Nombre"))
+            mQuery.From(New TFrom("Sucursal", "A", True))
+            mQuery.From(New TFrom("Exp_Suborden_Encabezado_Par", "B", True))
+
+            mQuery.Where(New TField("B", "Emp_Id"), , New TValue(pEmp_Id))
+            mQuery.Where(New TField("B", "CC_Id"), , New TValue(pCC_Id))
+            mQuery.Where(New TField("B", "Orden_Id"), , New TValue(pOrden_Id))
+            mQuery.Where(New TField("A", "Emp_Id"), , New TField("B", "Emp_Id"))
+            mQuery.Where(New TField("A", "Suc_Id"), , New TField("B", "Suc_Id"))
+
+            If mQuery.Open Then
+                For Each A As DataRow In mQuery.Data.Rows
+                    Dim mSucursal As New AccesoTablas.TRegSucursal
+                    mSucursal.Emp_Id = A("EmpId")
+                    mSucursal.Suc_Id = A("Id")
+                    mSucursal.Nombre = A("Nombre")
+                    mSucursales.Add(mSucursal)
+                Next
+                Return mSucursales
+            Else
+                MENSAJES.Save_Msg(Me, mQuery.MSG_Error, "Picking_Obtener_Sucursales_X_Orden")
+                _MsgError = mQuery.MSG_Error
+                Return Nothing
+            End If
+
+        Catch ex As Exception
+            MENSAJES.Save_Msg(Me, ex.Message, "Picking_Obtener_Sucursales_X_Orden")
+            _MsgError = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
 End Class

@@ -7,7 +7,6 @@ Imports Welvavex.Parametros
 
 Partial Public Class TExp_Orden_Encabezado_Par
     Inherits TManagerTable
-    Public Property Col As TRegExp_Orden_Encabezado_Par
 
 
     ''' <summary>

@@ -43,9 +43,9 @@ Public Class TExp_Ubicacion_Detalle : Inherits TManagerTable
                 .Table = "Exp_Ubicacion_Detalle"
                 .SetValue("Latitud", New TValue(_Cols.Latitud))
                 .SetValue("Longitud", New TValue(_Cols.Longitud))
-                .Where(New TField("Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Ubicacion_Id"), Oper_Igual, New TValue(_Cols.Ubicacion_Id))
-                .Where(New TField("Detalle_Id"), Oper_Igual, New TValue(_Cols.Detalle_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Ubicacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ubicacion_Id))
+                .Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
                 ' On failure the library message is logged under the label "Modify" and kept
                 ' in _MsgError. The caller gets False rather than an exception.
                 If .Execute Then
@@ -100,9 +100,9 @@ Public Class TExp_Ubicacion_Detalle : Inherits TManagerTable
             _query.Selected(New TField("A", "Latitud"))
             _query.Selected(New TField("A", "Longitud"))
             _query.From(New TFrom("Exp_Ubicacion_Detalle", "A", True))
-            _query.Where(New TField("A", "Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-            _query.Where(New TField("A", "Ubicacion_Id"), Oper_Igual, New TValue(_Cols.Ubicacion_id))
-            _query.Where(New TField("A", "Detalle_Id"), Oper_Igual, New TValue(_Cols.Detalle_Id))
+            _query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _query.Where(New TField("A", "Ubicacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ubicacion_id))
+            _query.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
             If _query.Open() Then
                 If _query.RowCount > 0 Then
                     _Eof = False

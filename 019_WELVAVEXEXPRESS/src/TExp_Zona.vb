@@ -71,9 +71,9 @@ Public Class TExp_Zona : Inherits TManagerTable
                 .SetValue("Zona_HoraFinal", New TValue(_Cols.HoraFinal))
                 .SetValue("Zona_Fec_Actualizacion", New TValue(_Cols.Fec_Actualizacion))
 
-                .Where(New TField("Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("CC_id"), Oper_Igual, New TValue(_Cols.CC_id))
-                .Where(New TField("Zona_id"), Oper_Igual, New TValue(_Cols.Zona_id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+                .Where(New TField("Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
 
                 If .Execute Then
                     Return True
@@ -100,9 +100,9 @@ Public Class TExp_Zona : Inherits TManagerTable
             ' The branch lookup uses the same three key parts as the zone. Branches of a zone with
             ' the same number under another call center therefore do not block it.
             _query.From(New TFrom("Exp_Sucursal_x_Zona","A",True))
-            _query.Where(New TField("Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-            _query.Where(New TField("Zona_id"), Oper_Igual, New TValue(_Cols.Zona_id))
-            _query.Where(New TField("CC_id"), Oper_Igual, New TValue(_Cols.CC_id))
+            _query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _query.Where(New TField("Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
+            _query.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
             If _query.Open Then
                 ' A single linked branch is enough to refuse. The message is both logged and kept
                 ' in _MsgError, and nothing is deleted.
@@ -115,9 +115,9 @@ Public Class TExp_Zona : Inherits TManagerTable
             Dim _Del As New TDelete(_Transaccion.Conexion)
             With _Del
                 .Table = "Exp_Zona"
-                .Where(New TField("Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("CC_id"), Oper_Igual, New TValue(_Cols.CC_id))
-                .Where(New TField("Zona_id"), Oper_Igual, New TValue(_Cols.Zona_id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+                .Where(New TField("Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
 
                 If .Execute() Then
                     Return True
@@ -151,9 +151,9 @@ Public Class TExp_Zona : Inherits TManagerTable
             _query.Selected(New TField("A", "Zona_Fec_Actualizacion"))
             'join
             _query.From(New TFrom("Exp_Zona", "A", True))
-            _query.Where(New TField("A", "Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-            _query.Where(New TField("A", "CC_id"), Oper_Igual, New TValue(_Cols.CC_id))
-            _query.Where(New TField("A", "Zona_id"), Oper_Igual, New TValue(_Cols.Zona_id))
+            _query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _query.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+            _query.Where(New TField("A", "Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
             If _query.Open() Then
                 If _query.RowCount > 0 Then
                     _Eof = False
@@ -193,19 +193,19 @@ Public Class TExp_Zona : Inherits TManagerTable
             'join
             _query.From(New TFrom("Exp_Zona", "A", True))
             '***Filtro obligado por Empresa
-            _query.Where(New TField("A", "Emp_Id"), Oper_Igual, New TValue(Param.Empresa))
+            _query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' A CallCenter_Id of 0 or less drops the call center filter, which lists the zones of
             ' every call center in the company.
             If Param.CallCenter_Id > 0 Then
-                _query.Where(New TField("A", "CC_id"), Oper_Igual, New TValue(Param.CallCenter_Id))
+                _query.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(Param.CallCenter_Id))
             End If
 
             ' Any TipoFiltro other than Id or Nombre adds no filter. With Nombre, Zona_Descripcion
-            ' is compared to Param.Nombre through Oper_Empieza_cadena.
+            ' is compared to Param.Nombre through OperadoresFiltros.Empieza_con.
             If Param.TipoFiltro = TParam.Id Then
-                _query.Where(New TField("A", "Zona_id"), Oper_Igual, New TValue(Param.Id))
+                _query.Where(New TField("A", "Zona_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _query.Where(New TField("A", "Zona_Descripcion"), Oper_Empieza_cadena, New TConjunto(Param.Nombre))
+                _query.Where(New TField("A", "Zona_Descripcion"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
             End If
             If _query.Open() Then
                 ' An empty result still counts as success. True is returned with _Eof set, so
@@ -253,8 +253,8 @@ Public Class TExp_Zona : Inherits TManagerTable
         Dim _Query As New TQuery(_Transaccion.Conexion)
         _Query.Selected(New TMax(New TField("A", "Zona_id"), "Maximo"))
         _Query.From(New TFrom("Exp_Zona", "A", True))
-        _Query.Where(New TField("A", "Emp_Id"), Oper_Igual, New TValue(_Cols.Emp_Id))
-        _Query.Where(New TField("A", "CC_Id"), Oper_Igual, New TValue(_Cols.CC_id))
+        _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        _Query.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
         If _Query.Open Then
             '---Si no hay datos,es regreso un 1
             If IsDBNull(_Query.Data.Rows(0).Item("Maximo")) Then

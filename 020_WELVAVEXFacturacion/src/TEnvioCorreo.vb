@@ -109,7 +109,7 @@ Public Class TEnvioCorreo
             miSQL.Where(New TField("A", "FacturaTipo_id"), New TValue(1))
             ' Each failure raises Cola_Intento by one in the database. Once it reaches
             ' NumMaxIntentos, the row is no longer selected and stays in the queue.
-            miSQL.Where(New TField("A", "Cola_Intento"), Menor, New TValue(NumMaxIntentos))
+            miSQL.Where(New TField("A", "Cola_Intento"), OperadoresFiltros.Menor, New TValue(NumMaxIntentos))
             miSQL.OrdenBy(New TField("Consecutivo"))
             If miSQL.Open Then
                 Dim ListaCorreos As New List(Of EmailToSend)
@@ -664,7 +664,7 @@ Public Class TEnvioCorreo
             Dim miSQL As New TUpdate(Me._Transaccion.Conexion)
             miSQL.Table = "PV_Cola_Envio_Correo"
             ' The increment is evaluated in the database on the current value.
-            miSQL.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), Sumar, New TValue(1)))
+            miSQL.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.Sumar, New TValue(1)))
             miSQL.SetValue("Cola_MSG_Error", New TValue(MensajeError))
             miSQL.SetValue("Cola_Ultimo_Envio", New TGetDate)
             miSQL.Where(New TField("Consecutivo"), New TValue(pRow.Id))

@@ -11,35 +11,7 @@ Partial Public Class TFactura
     Inherits TManagerTable
 
 #Region "Propiedades"
-
-
-    Public Property Col() As TRegFactura
-        Get
-            Return _Cols
-        End Get
-        Set(ByVal Value As TRegFactura)
-            _Cols = Value
-        End Set
-    End Property
-
-    Public ReadOnly Property Detalle() As DataTable
-        Get
-            Return _Data.Tables("Detalle")
-        End Get
-    End Property
-    Public ReadOnly Property Encabezado() As DataTable
-        Get
-            Return _Data.Tables("Encabezado")
-        End Get
-    End Property
-    Public Property RegCaja() As TRegCaja
-        Get
-            Return _RegCaja
-        End Get
-        Set(ByVal Value As TRegCaja)
-            _RegCaja = Value
-        End Set
-    End Property
+    ' Col, Detalle, Encabezado and RegCaja are declared once, in TFactura.vb.
 #End Region
 
     Private Function GenerarTablaDetalle() As DataTable

@@ -16,30 +16,7 @@ Partial Public Class TFactura
 
 #End Region
 #Region "Propiedades"
-
-    '*-[11/01/2016]------------
-    Public ReadOnly Property Detalle As DataTable
-        Get
-            ' Returns Nothing if Detalle holds no table named "Detalle".
-            Return _Cols.Detalle.Tables("Detalle")
-        End Get
-    End Property
-
-    Public ReadOnly Property FormaPago As DataTable
-        Get
-            ' The indexer returns Nothing when no "FormaPago" table was added, which happens when
-            ' a document has no payment rows.
-            Return _Cols.Detalle.Tables("FormaPago")
-        End Get
-    End Property
-
-    Public ReadOnly Property Regalia_Id As Long
-        Get
-            ' Complimentary-goods documents reuse the Factura_Id key field for their Regalia_Id.
-            Return _Cols.Factura_Id
-        End Get
-    End Property
-
+    ' Detalle, FormaPago and Regalia_Id are declared once, in TFactura.vb.
 #End Region
 #Region "Metodos Privados"
 

@@ -2,7 +2,7 @@ Imports System.Security.Cryptography
 Imports System.Drawing
 Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 Partial Public Class TFactura
     Inherits TManagerTable

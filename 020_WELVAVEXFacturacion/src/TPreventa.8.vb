@@ -14,7 +14,7 @@ Partial Public Class TPreventa
     ''' row. TipoDoc_id is copied into _Cols but is not used as a filter. Returns False with
     ''' _MsgError set on failure.
     ''' </summary>
-    Protected Overrides Function Eliminar_Encabezado() As Boolean
+    Protected Function Eliminar_Encabezado() As Boolean
         Try
             Dim _Query As New TDelete(_Transaccion.Conexion)
             ' An empty Encabezado table throws here, and the Catch reports it with the Encabezado
@@ -128,7 +128,7 @@ Partial Public Class TPreventa
     ''' Deletes every line of the pre-sale. It also sets the shared key fields, so the other
     ''' Eliminar_Detalle_* methods depend on it running first.
     ''' </summary>
-    Protected Overrides Function Eliminar_Detalle() As Boolean
+    Protected Function Eliminar_Detalle() As Boolean
         Try
             Dim X As Integer
             Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -162,7 +162,7 @@ Partial Public Class TPreventa
         End Try
     End Function
 
-    Protected Overrides Function Eliminar_Detalle_Descuento() As Boolean
+    Protected Function Eliminar_Detalle_Descuento() As Boolean
         Try
             Dim X As Integer
             Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -191,7 +191,7 @@ Partial Public Class TPreventa
     End Function
 
 
-    Protected Overrides Function Eliminar_Detalle_Descuento_Nota() As Boolean
+    Protected Function Eliminar_Detalle_Descuento_Nota() As Boolean
         Try
             Dim X As Integer
             Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -218,7 +218,7 @@ Partial Public Class TPreventa
     End Function
 
 
-    Protected Overrides Function Eliminar_Detalle_Serie() As Boolean
+    Protected Function Eliminar_Detalle_Serie() As Boolean
         Try
             If _Data.Tables.Contains("Serie") Then
                 Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -243,7 +243,7 @@ Partial Public Class TPreventa
     End Function
 
 
-    Protected Overrides Function Eliminar_Detalle_Observaciones() As Boolean
+    Protected Function Eliminar_Detalle_Observaciones() As Boolean
         Try
             Dim X As Integer
             Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -268,7 +268,7 @@ Partial Public Class TPreventa
     End Function
 
 
-    Protected Overrides Function Eliminar_Detalle_Servicio() As Boolean
+    Protected Function Eliminar_Detalle_Servicio() As Boolean
         Try
             If _Data.Tables.Contains("Servicio") Then
                 Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -292,7 +292,7 @@ Partial Public Class TPreventa
             Return False
         End Try
     End Function
-    Protected Overrides Function Eliminar_Detalle_Pendiente_Entrega() As Boolean
+    Protected Function Eliminar_Detalle_Pendiente_Entrega() As Boolean
         Try
             If _Data.Tables.Contains("Pendiente_Entrega") Then
                 Dim _Query As New TDelete(_Transaccion.Conexion)
@@ -316,7 +316,7 @@ Partial Public Class TPreventa
             Return False
         End Try
     End Function
-    Protected Overrides Function Eliminar_Detalle_Servicio_Impuesto() As Boolean
+    Protected Function Eliminar_Detalle_Servicio_Impuesto() As Boolean
         Try
             ' Gated on its own Servicio_Impuesto table, independent of whether Servicio is
             ' present.
@@ -343,7 +343,7 @@ Partial Public Class TPreventa
         End Try
     End Function
 
-    Protected Overrides Function Eliminar_Detalle_Promocion() As Boolean
+    Protected Function Eliminar_Detalle_Promocion() As Boolean
         Try
             Dim X As Integer
             Dim _Query As New TDelete(_Transaccion.Conexion)

@@ -46,7 +46,7 @@ Partial Public Class TPreventa
     ''' DataTable properties stay Nothing unless loadstruct is True or Crear_Estructuras_Tablas
     ''' is called later.
     ''' </summary>
-    Public Overloads Sub New(ByVal pConexion As Acceso_Generico, Optional ByVal loadstruct As Boolean = False)
+    Public Sub New(ByVal pConexion As Acceso_Generico, Optional ByVal loadstruct As Boolean = False)
         MyBase.New(pConexion)
         Me._AplicaComprometido = False
         Me._Cols = New TRegPreventa
