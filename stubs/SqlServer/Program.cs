@@ -68,7 +68,7 @@ sealed class ColumnCatalog
         using var command = new NpgsqlCommand(@"SELECT c.oid, a.attnum, coalesce(s.name, a.attname), coalesce(s.type, ''), a.attidentity <> ''
             FROM pg_attribute a JOIN pg_class c ON c.oid = a.attrelid JOIN pg_namespace n ON n.oid = c.relnamespace
             LEFT JOIN sqlserver_columns s ON s.tbl = c.relname AND s.col = a.attname
-            WHERE n.nspname = 'public' AND a.attnum > 0 AND NOT a.attisdropped AND c.relkind IN ('r', 'v')", pg);
+            WHERE n.nspname IN ('public', 'sys', 'sql_information_schema', 'msdb') AND a.attnum > 0 AND NOT a.attisdropped AND c.relkind IN ('r', 'v')", pg);
         using (var reader = command.ExecuteReader())
             while (reader.Read()) loaded[(reader.GetFieldValue<uint>(0), reader.GetInt16(1))] = (reader.GetString(2), reader.GetString(3), reader.GetBoolean(4));
         columns = loaded;
@@ -343,13 +343,20 @@ sealed class Session(TcpClient client)
         var aliases = SelectListNames(original, schema.Count);
         var columns = new List<Column>();
         string text = Translator.Text(original);
+        bool reloaded = false;
         for (int i = 0; i < schema.Count; i++)
         {
             var s = schema[i];
             var c = new Column();
             (string Name, string Type, bool Identity) info = default;
             bool known = s.TableOID is uint oid && oid != 0 && catalog.TryGet(oid, s.ColumnAttributeNumber ?? 0, out info);
-            if (!known && s.TableOID is uint missing && missing != 0) { catalog.Load(pg); known = catalog.TryGet(missing, s.ColumnAttributeNumber ?? 0, out info); }
+            if (!known && s.TableOID is uint missing && missing != 0 && !reloaded)
+            {
+                // a table made since (SELECT INTO): the reader holds this connection, so read the catalog on another
+                using (var other = new NpgsqlConnection(Program.PostgreSql + ";Database=" + pg.Database)) { other.Open(); catalog.Load(other); }
+                reloaded = true;
+                known = catalog.TryGet(missing, s.ColumnAttributeNumber ?? 0, out info);
+            }
             c.Name = aliases?[i] ?? (known ? info.Name : "");
             if (aliases == null) c.Name = Spelling(text, s.ColumnName, known ? info.Name : null);
             c.Identity = known && info.Identity;

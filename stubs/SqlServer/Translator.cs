@@ -56,7 +56,7 @@ static class Translator
         ["yy"] = "year", ["yyyy"] = "year", ["qq"] = "quarter", ["q"] = "quarter", ["mm"] = "month", ["m"] = "month",
         ["dy"] = "dayofyear", ["y"] = "dayofyear", ["dd"] = "day", ["d"] = "day", ["wk"] = "week", ["ww"] = "week",
         ["dw"] = "weekday", ["w"] = "weekday", ["hh"] = "hour", ["mi"] = "minute", ["n"] = "minute", ["ss"] = "second",
-        ["s"] = "second", ["ms"] = "millisecond",
+        ["s"] = "second", ["ms"] = "millisecond", ["isowk"] = "isoweek", ["isoww"] = "isoweek", ["iso_week"] = "isoweek",
     };
 
     public static List<Tok> Tokenize(string sql)
@@ -221,13 +221,14 @@ static class Translator
             { Remove(t, i, Close(t, n)); i--; }
             else if (tok.Is("dbo") && n > 0 && t[n].IsSym("."))
             {
-                // db.dbo.T and dbo.T: the table name alone
+                // db.dbo.T and dbo.T: the table name alone; msdb.dbo.T: msdb.T
                 int p = Prev(t, i);
-                int from = p > 0 && t[p].IsSym(".") && Prev(t, p) >= 0 && t[Prev(t, p)].Kind == K.Word ? Prev(t, p) : i;
+                int from = p > 0 && t[p].IsSym(".") && Prev(t, p) >= 0 && t[Prev(t, p)].Kind == K.Word && !t[Prev(t, p)].Is("msdb") ? Prev(t, p) : i;
                 Remove(t, from, n); i = from - 1;
             }
             else if (n > 0 && t[n].IsSym(".") && NextTok(t, n).IsSym(".") && tok.Kind == K.Word) { Remove(t, i, Next(t, n)); i--; }
             else if (tok.Is("isnull") && n > 0 && t[n].IsSym("(")) t[i] = Raw("sql_isnull");
+            else if (tok.Is("information_schema") && n > 0 && t[n].IsSym(".")) t[i] = Raw("sql_information_schema");
             else if (tok.IsAny("dateadd", "datepart", "datediff", "datename") && n > 0 && t[n].IsSym("("))
             {
                 int part = Next(t, n);
@@ -307,6 +308,8 @@ static class Translator
         string baseType = Regex.Match(type, @"^\w+").Value.ToLowerInvariant();
         if (style != null && DateStyles.TryGetValue(style.Trim(), out var format))
         {
+            // text keeps its characters: SQL Server applies a style to dates only
+            if (baseType is "varchar" or "nvarchar" or "char" or "nchar" && expression.StartsWith('\'')) return $"CAST({expression} AS {MapType(type, false)})";
             if (baseType is "varchar" or "nvarchar" or "char" or "nchar")
             {
                 var length = Regex.Match(type, @"\((\d+)\)").Groups[1].Value;

@@ -13,6 +13,8 @@ CREATE OPERATOR = (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = sql_bool_eq
 CREATE OPERATOR <> (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = sql_bool_ne);
 CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_eq);
 CREATE OPERATOR <> (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = sql_int_ne);
+CREATE FUNCTION sql_bool_and(boolean, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 AND $2';
+CREATE OPERATOR & (LEFTARG = boolean, RIGHTARG = boolean, FUNCTION = sql_bool_and);
 
 -- LIKE on a number column compares its text, as SQL Server converts it
 CREATE FUNCTION sql_int_like(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
@@ -59,6 +61,7 @@ CREATE FUNCTION datepart(text, timestamp) RETURNS integer LANGUAGE sql IMMUTABLE
   SELECT CASE $1 WHEN 'weekday' THEN extract(dow FROM $2)::integer + 1
     WHEN 'dayofyear' THEN extract(doy FROM $2)::integer
     WHEN 'week' THEN (extract(doy FROM $2)::integer + extract(dow FROM date_trunc('year', $2))::integer - 1) / 7 + 1
+    WHEN 'isoweek' THEN extract(week FROM $2)::integer
     WHEN 'millisecond' THEN (extract(milliseconds FROM $2)::integer % 1000)
     WHEN 'second' THEN floor(extract(second FROM $2))::integer
     ELSE date_part($1, $2)::integer END $$;
@@ -84,3 +87,24 @@ BEGIN
 END $$;
 CREATE FUNCTION sql_identity() RETURNS numeric LANGUAGE plpgsql VOLATILE AS $$
 BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $$;
+
+-- sys.objects, sys.columns and INFORMATION_SCHEMA.VIEWS/COLUMNS (the stand-in reads INFORMATION_SCHEMA as
+-- sql_information_schema): the tables and views of the database, their columns with the names CREATE TABLE gave them
+CREATE SCHEMA sys;
+CREATE VIEW sys.objects AS SELECT c.oid::integer AS object_id, c.relname::citext AS name, (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::citext AS type
+  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v') AND c.relname <> 'sqlserver_columns';
+CREATE VIEW sys.columns AS SELECT o.object_id, coalesce(s.name, a.attname)::citext AS name, a.attnum::integer AS column_id
+  FROM sys.objects o JOIN pg_attribute a ON a.attrelid = o.object_id::oid AND a.attnum > 0 AND NOT a.attisdropped
+  LEFT JOIN sqlserver_columns s ON s.tbl = o.name::text AND s.col = a.attname;
+CREATE SCHEMA sql_information_schema;
+CREATE VIEW sql_information_schema.views AS SELECT current_database()::citext AS table_catalog, 'dbo'::citext AS table_schema, name AS table_name
+  FROM sys.objects WHERE type = 'V';
+CREATE VIEW sql_information_schema.columns AS SELECT current_database()::citext AS table_catalog, 'dbo'::citext AS table_schema, o.name AS table_name,
+  c.name AS column_name, c.column_id AS ordinal_position FROM sys.objects o JOIN sys.columns c ON c.object_id = o.object_id;
+
+-- msdb.dbo.sysjobs, sysjobhistory, syscategories (the stand-in reads msdb.dbo.T as msdb.T): SQL Server Agent's jobs; the stand-in runs none
+CREATE SCHEMA msdb;
+CREATE TABLE msdb.syscategories (category_id integer, name citext);
+CREATE TABLE msdb.sysjobs (job_id uuid, name citext, category_id integer);
+CREATE TABLE msdb.sysjobhistory (instance_id integer, job_id uuid, step_id integer, step_name citext, run_status integer, run_date integer,
+  run_time integer, run_duration integer, message citext, server citext);

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
 using Xunit;
@@ -74,7 +75,8 @@ namespace SqlServerStub.Tests
                     "Convert(VarChar(8), A.Fecha, 108) F108, CONVERT(VARCHAR(9), A.Fecha, 6) F6, Convert(VarChar(12), A.Fecha, 114) F114, " +
                     "Convert(VarChar(10), A.Fecha, 105) F105, Convert(VarChar(19), A.Fecha, 120) F120, CONVERT(INT, '42') Numero, " +
                     "CAST (A.Activo as Int) Entero, DateAdd(day, 30, A.Fecha) Vence, DatePart(month, A.Fecha) Mes, DateDiff(day, A.Fecha, '20240110') Dias, " +
-                    "isNull(A.Monto, 0) Monto, A.Nombre + ' ' + [Nombre] Doble, getdate() Ahora, COUNT(A.Id) " +
+                    "isNull(A.Monto, 0) Monto, A.Nombre + ' ' + [Nombre] Doble, getdate() Ahora, COUNT(A.Id), DatePart(isoww, '20210103') Semana, " +
+                    "DATEPART (ISO_WEEK, A.Fecha) SemanaIso, Convert(VarChar(10), '20240105 08:09:10', 112) Texto, (A.Activo & A.Activo) Ambos " +
                     "From dbo.Stub_Funciones A WITH(NOLOCK) Where A.Nombre = 'ANA' And A.Nombre Like 'an%' And A.Activo = 0 " +
                     "Group By A.Fecha, A.Activo, A.Monto, A.Nombre").Rows[0];
                 Assert.Equal("20240105", row["F112"]);
@@ -95,6 +97,34 @@ namespace SqlServerStub.Tests
                 Assert.True(Math.Abs(((DateTime)row["Ahora"] - DateTime.Now).TotalMinutes) < 1);
                 Assert.Equal("Column1", row.Table.Columns[16].ColumnName);
                 Assert.Equal(1, row[16]);
+                Assert.Equal(53, row["Semana"]);
+                Assert.Equal(1, row["SemanaIso"]);
+                Assert.Equal("20240105 0", row["Texto"]);
+                Assert.Equal(false, row["Ambos"]);
+            }
+        }
+
+        [Fact]
+        public void CatalogViewsNameTheColumnsAsCreated()
+        {
+            using (var connection = Open())
+            {
+                Run(connection, "DROP VIEW IF EXISTS Stub_Catalogo_Vista");
+                CreateTable(connection, "Stub_Catalogo");
+                Run(connection, "CREATE VIEW Stub_Catalogo_Vista AS Select Id, Nombre From Stub_Catalogo");
+                var names = new List<string>();
+                foreach (DataRow row in Select(connection, "select c.name Columna from sys.objects o inner join sys.columns c ON o.object_id = c.object_id where o.type='U' and o.name = 'Stub_Catalogo'").Rows)
+                    names.Add((string)row["Columna"]);
+                Assert.Contains("Nombre", names);
+                Assert.Equal(10, names.Count);
+                Assert.Equal(2, Select(connection, "select c.COLUMN_NAME Columna from INFORMATION_SCHEMA.VIEWS v inner join INFORMATION_SCHEMA.COLUMNS c " +
+                    "on c.TABLE_SCHEMA = v.TABLE_SCHEMA and c.TABLE_NAME = v.TABLE_NAME where v.TABLE_NAME = 'Stub_Catalogo_Vista'").Rows.Count);
+                Assert.Equal(0, Select(connection, "Select J.Job_id, H.Step_Name From msdb.dbo.sysjobhistory H, msdb.dbo.sysjobs J Where H.Job_id = J.Job_id " +
+                    "and H.instance_id = All (Select Top 1 Instance_id From msdb.dbo.sysjobhistory Where msdb.dbo.sysjobhistory.Job_id = J.Job_id Order by instance_id Desc)").Rows.Count);
+                // a table made without CREATE TABLE is read while its result is open
+                Run(connection, "DROP TABLE IF EXISTS Stub_Catalogo_Copia");
+                Run(connection, "Select Id, Nombre Into Stub_Catalogo_Copia From Stub_Catalogo");
+                Assert.Equal(0, Select(connection, "Select * From Stub_Catalogo_Copia").Rows.Count);
             }
         }
 
