@@ -1,0 +1,121 @@
+using System;
+using System.Data;
+using System.Linq;
+using WELVAVEX.AccesoDatos;
+using WELVAVEX.AccesoTablas;
+using WELVAVEX.Planillas;
+using Xunit;
+
+namespace WELVAVEX.Planillas.Tests
+{
+    public class PlanillasTests
+    {
+        static readonly string Cadena = Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION")
+            ?? "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5";
+
+        // The connection as the program makes it: a TTransaction over Acceso_MSSQLServer, whose Conexion goes to the class.
+        static Acceso_Generico Conexion() => new TTransaction(new Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion;
+
+        // Part 026's ids start at 26000; each test takes its own employee.
+        static TEmpleado Empleado_Nuevo(int pEmpleado)
+        {
+            var vConexion = Conexion();
+            var vBorrar = new TDelete(vConexion) { Table = "PL_Empleados" };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            vBorrar.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            var vInsert = new TInsert(vConexion) { Table = "PL_Empleados" };
+            vInsert.Into("Empresa", new TValue(26));
+            vInsert.Into("Empleado", new TValue(pEmpleado));
+            vInsert.Into("Estado", new TValue("A"));
+            vInsert.Into("Password", new TValue(""));
+            vInsert.Into("CambiaPassword", new TValue(0));
+            Assert.True(vInsert.Execute(), vInsert.MSG_Error);
+            var vEmpleado = new TEmpleado(vConexion);
+            vEmpleado.cols.Empresa = 26;
+            vEmpleado.cols.Empleado = pEmpleado;
+            return vEmpleado;
+        }
+
+        static bool CambiaPassword(int pEmpleado)
+        {
+            var vQuery = new TQuery(Conexion());
+            vQuery.Selected(new TField("A", "CambiaPassword"));
+            vQuery.From(new TFrom("PL_Empleados", "A", true));
+            vQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            vQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+            Assert.True(vQuery.Open(), vQuery.MSG_Error);
+            return vQuery.Data.Rows[0].Field<bool>("CambiaPassword");
+        }
+
+        // As 014 TPlanilla recovers a password: GeneraClave gives six digits, keeps their AES form and forces a change.
+        [Fact]
+        public void GeneraClave_GuardaSeisDigitosCifradosQueVerificaClaveAcepta()
+        {
+            TEmpleado vEmpleado = Empleado_Nuevo(26001);
+            var vUsuario = new TRegSegUsuario();
+
+            string vClave = vEmpleado.GeneraClave(vUsuario);
+
+            Assert.Matches("^[0-9]{6}$", vClave);
+            Assert.True(CambiaPassword(26001));
+            Assert.True(vEmpleado.VerificaClave(vUsuario.Encriptar(vClave, true)));
+            Assert.False(vEmpleado.VerificaClave(vClave));
+        }
+
+        // As 014 TPlanilla changes a password: ActualizaClave keeps the new one and lifts the forced change.
+        [Fact]
+        public void ActualizaClave_CambiaLaClaveYQuitaElCambioObligado()
+        {
+            TEmpleado vEmpleado = Empleado_Nuevo(26002);
+            var vUsuario = new TRegSegUsuario();
+            string vAnterior = vUsuario.Encriptar(vEmpleado.GeneraClave(vUsuario), true);
+            string vNueva = vUsuario.Encriptar("nueva-26002", true);
+
+            Assert.True(vEmpleado.ActualizaClave(vNueva));
+
+            Assert.False(CambiaPassword(26002));
+            Assert.True(vEmpleado.VerificaClave(vNueva));
+            Assert.False(vEmpleado.VerificaClave(vAnterior));
+        }
+
+        // An employee that is not in PL_Empleados: no row changes, so neither call reports success.
+        [Fact]
+        public void UnEmpleadoQueNoExiste_NoRecibeClave()
+        {
+            var vEmpleado = new TEmpleado(Conexion());
+            vEmpleado.cols.Empresa = 26;
+            vEmpleado.cols.Empleado = 26999;
+
+            Assert.Equal("Error al actualizar el empleado", vEmpleado.GeneraClave(new TRegSegUsuario()));
+            Assert.False(vEmpleado.ActualizaClave("x"));
+        }
+
+        // Desde and Hasta together are the key of a vacation range: Modificar and Eliminar touch only the row with both.
+        [Fact]
+        public void RangosVacaciones_ElParDesdeHastaEsLaLlave()
+        {
+            var vRangos = new TRangosVacacionesAcumuladas(Conexion());
+            foreach (var (vDesde, vHasta) in new[] { (26000m, 26001m), (26000m, 26002m) })
+            {
+                vRangos.Cols = new TRegRangosVacacionesAcumuladas { Desde = vDesde, Hasta = vHasta };
+                vRangos.Eliminar();
+                vRangos.Cols.Dias = 2;
+                Assert.True(vRangos.Guardar(), vRangos.MsgError);
+            }
+
+            vRangos.Cols = new TRegRangosVacacionesAcumuladas { Desde = 26000m, Hasta = 26002m, Dias = 9 };
+            Assert.True(vRangos.Modificar(), vRangos.MsgError);
+
+            vRangos.Cols = new TRegRangosVacacionesAcumuladas { Desde = 26000m, Hasta = 26001m };
+            Assert.True(vRangos.ListKey());
+            Assert.Equal(2m, vRangos.Cols.Dias);
+            Assert.True(vRangos.Eliminar());
+            Assert.False(vRangos.ListKey());
+
+            vRangos.Cols = new TRegRangosVacacionesAcumuladas { Desde = 26000m, Hasta = 26002m };
+            Assert.True(vRangos.ListKey());
+            Assert.Equal(9m, vRangos.Cols.Dias);
+        }
+    }
+}
