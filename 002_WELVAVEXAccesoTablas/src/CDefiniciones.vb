@@ -267,6 +267,8 @@ Public Enum TParam
     No = Codigo
     Si = Nombre
     Id_Tipo_Unidad = Tipo_Unidad
+    ' Part 012 (TDistribucion.Cargar_Boletas): the local slips, entered from the supplier's manual cash invoice.
+    T_Factura_Contado_Manual = Local
 End Enum
 
 
@@ -349,6 +351,12 @@ Public Enum TFormatoPais
     Guatemala
     Honduras
     Nicaragua
+    ' The names part 012 (TDespacho) reads the company's Formato_Pais by, and the formats it adds.
+    CostaRica_Formato = CostaRica
+    PaisSV = ElSalvador
+    Panama_Formato = 5
+    Colombia_Formato = 6
+    PaisOtro = 7
 End Enum
 
 End Namespace

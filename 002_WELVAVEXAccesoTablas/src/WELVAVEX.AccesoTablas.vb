@@ -104,6 +104,8 @@ Public Enum TTipoDoc
     Nota = Apartado
     Nota_Pedido = Apartado
     Tk_Recibo = Recibo
+    ' Name part 015 (TFacturacion) searches a client's payment of an outside service by.
+    PAGO_CLIENTE = Recibo_Servicio
 End Enum
 
 Public Enum tipoFactura
@@ -146,6 +148,17 @@ Public Enum TTipoInterfaz
     ' Financial interfaces part 020 (TFactura, TDevolucion) tests for.
     WeldaRel
     Automatica
+    ' Financial interfaces part 015 (TCuentasXCobrar) chooses the receivables source by.
+    ASIENTOS_ALEGRA
+    ASIENTOS_CONTA_SISTEMA_N8
+    SYSCOM_XML_JE
+    SAP_BUSINESS_ONE
+    SAP_SERVICE_LAYER
+    SAP_HANA
+    ' Accounting systems part 015 (TContabilidad) reads its catalogues from through 024's TCatalogoConta.
+    SIIGO
+    Contapyme
+    ContaSimpleWeb
 End Enum
 
 ''' <summary>
@@ -196,6 +209,15 @@ Public Enum Tipo_Pedido
     Franquicia
     RegimenSimplificado
     Cliente
+    ' The names part 012 (TDespacho) uses for a dispatch: a branch's normal order; a customer's
+    ' order, invoiced from its pre-invoice; franchise and simplified-regime orders, invoiced by the
+    ' CEDI against the branch's slip (Boleta_Local_Factura_CEDI).
+    Normal = Sucursal
+    Prefactura = Cliente
+    FacturaCEDI = Franquicia
+    BoletaFactura = Franquicia
+    BoletaCEDI = RegimenSimplificado
+    Pedido = RegimenSimplificado
 End Enum
 
 ''' <summary>
@@ -240,6 +262,10 @@ Public Enum TTipo_Tarjeta
     PUNTOS
     CUPON
     CUPON_AUTOMATICO
+    ' Names part 015 (TLealtad) uses: no card resolved yet, the e-wallet, the points card.
+    Ninguno = TODAS
+    MonederoElectronico = MONEDERO
+    Tarjeta = PUNTOS
 End Enum
 
 ''' <summary>
@@ -594,6 +620,214 @@ Public Enum TTipoReporte
     Reporte_Regalias_Bodega = 412
     Reporte_Lotes_X_Vencer = 413
     Reporte_Call_Back_Lotes = 414
+
+    ' Names part 015 (TReport.Generar_Reporte) uses for the members above.
+    ApartadosAVencer = Fact_ApartadosAVencer
+    ApartadosAbonos = Fact_ApartadosAbonos
+    ApartadosArticulos = Fact_ApartadosArticulos
+    ApartadosConSaldo = Fact_ApartadosConSaldo
+    ApartadosVencidos = Fact_ApartadosVencidos
+    ArticulosEnValePendiente = INV_ArticuloEnValePendiente
+    ArticulosListadePrecios = Fact_ArticulosListaPrecios
+    ArticulosSugeridos = Com_SugeridosArticulos
+    ArticulosXProveedor = Inv_ArticulosXProveedor
+    AtencionRecepcionista = Exp_AtencioRecepcionista
+    BitacoraAgente = Bitacora_AgenteWeb
+    BitacoraGeneral = Seg_Bitacora_General
+    BitacoraPrecios = Bitacora_Precios
+    BitacoraXOpcion = Seg_Bitacora_x_Opcion
+    BoletaCEDIDetalle = Inv_BoletaCEDIDetalle
+    BoletaCEDIResumen = Inv_BoletaCEDIResumen
+    BoletaExteriorDetalle = Inv_BoletaExteriorDetalle
+    BoletaExteriorResumen = Inv_BoletaExteriorResumen
+    BoletaLocalCantEntrada = Inv_BoletaLocalCantEntrada
+    BoletaLocalCantFactura = Inv_BoletaLocalCantFactura
+    BoletinPrecios = Inv_Boletin_Precio
+    CF_Acciones_Otorgadas = Fact_CF_Acciones_Otorgadas
+    CierreDetalle = Fact_CierreDetalle
+    CierreDetallexFP = Fact_CierreDetalle_FormaPago
+    CierreDiario = Fact_Caja_Cierre_Diario
+    CierreXCaja = Fact_CierrexCaja
+    CierreXCajero = Fact_CierrexCajero
+    CierreXCajero_FaltanteSobrante = Fact_CierrexCajero_Faltantes
+    CierreXRetiroCaja = Fact_RetiroxCaja
+    CierreXRetiroSucursal = Fact_RetiroxSucursal
+    CierreXSucursal = Fact_CierrexSucursal
+    CierresPendientes = Fact_Cierres_Pendientes
+    CierresXRetiroCajero = Fact_RetiroxCajero
+    CierresXRetiroCajero_Detallado = Fact_RetiroxCajero_Detallado
+    ClienteFrecuente = Exp_ClienteFrecuente
+    ClientePedidoRealizado = Exp_ClientePedidoRealizado
+    ClientesAtendidosXSucursal = Fact_ClientesAtendidosXSucursal
+    ClientesPuntos = Fact_ClientesPuntos
+    CobroTarjetas = Fact_CobroTarjetas
+    ComisionPagos = Fact_Comision_Pago
+    Comision_Vendedor = Com_Comision_X_Vendedor
+    CompraColonia = Exp_CompraColonia
+    CompraServicioDomicilio = Exp_CompraServicioDomicilio
+    CorteVentas = Fact_CorteVentas
+    CorteVentasVendedor = Fact_CorteVentasVendedor
+    CostoDeVentas = Fact_CostoDeVentas
+    Demanda = Com_Demanda
+    Dep_AjusteManual = Deposito_AjustesManuales
+    Dep_ReporteDepositoNC = Deposito_DetalleDepyNC
+    Dep_ReporteRetiroSinDep = Deposito_RetiroSinDep
+    DepositosRetiro = Deposito_Sucursal
+    DespachadoGuiaTran = Inv_Desp_Guia_Transportista
+    DespachadosDetalle = Inv_Desp_DetXEmp
+    DevolucionesconSaldos = Devoluciones_con_Saldos
+    DistribucionCompraCentralizada = Com_Distribucion_Compras_Centralizadas
+    EfectividadxArticulo = Com_EfectividadArticulo
+    EfectividadxProveedor = Com_EfectividadProveedor
+    ExitenciasXCategorias = Inv_Existencias_Categoria
+    FactParaBoleta = Inv_Fact_Para_Boleta
+    Fact_Equiv_Medidas = Fact_EquivalenciasMedidas
+    Fact_PagosAutorizador = Fact_Pagos_Autorizador
+    Fact_VentasXCuponAutomatico = Fact_Ventas_Articulo_Cupon_Automatico
+    Guias = Inv_Doc_Guias
+    GuiasEstado = Inv_Guias_Estado
+    Incidencias = Fact_Incidencias
+    InvContable = Contable
+    Inv_ArtConComprometido = Inv_Articulos_Con_Comprometidos
+    Inv_ArtConTransito = Inv_Articulos_Con_Transito
+    Inv_ArticuloSinMovimiento = Inv_Articulos_Sin_Movimiento
+    Inv_ArticulosAlmacenFiscal_x_Art = Inv_Articulos_Alm_Fiscal_x_Art
+    Inv_ArticulosAlmacenFiscal_x_ProvArt = Inv_Articulos_Alm_Fiscal_x_ProvArt
+    Inv_AsientoResumen = Inv_Asientos_Resumen
+    Inv_BitacoraPedidos = Bitacora_Pedidos
+    Inv_ComentariosMovimientos = Comentarios_por_Movimientos
+    Inv_DespClientes = Inv_Desp_PedXCliente
+    Inv_DespRend = Inv_Desp_Rendimiento
+    Inv_DespRendUser = Inv_Desp_Rendimiento_Usuario
+    Inv_DespRendXDia = Inv_Desp_RendDiaXEmp
+    Inv_Desp_RendXMes = Inv_Desp_RendMesXEmp
+    Inv_Equiv_Medidas = Inv_EquivalenciasMedidas
+    Inv_MovimientosPendientes = Inv_Mov_Interbod_Pendiente_RE
+    Inv_MovimientosTraslados = Inv_Movimientos
+    Inv_MovimientosTrasladosEstado = Inv_MovimientosXEstado
+    Inv_MovimientosXBodega = Inv_Traslados
+    Inv_Regalias_Pendientes = Regalias_Pendientes
+    Inv_Regalias_Traslados = Regalia_Traslados
+    Inv_Res_Mov = Inv_Resumen_Mov
+    Inv_SaldosConCostov2 = Inv_SaldosConCosto
+    Inv_Trazabilidad = Trazabilidad
+    Inv_VariacionCostos = Inv_Variacion_Costos
+    Inv_VentasxTicketsConDesc = Fact_VentasXTicketsConDesc
+    ListaClientes = Fact_ListaClientes
+    ListadePrecios = Fact_ListaPrecios
+    LocalxDevoluciones = Inv_Locales_Vrs_Dev
+    MetasXSucursal = Fact_MetasXSucursal
+    MovimientosComprometidos = Inv_MovComprometidos
+    MovimientosTransitos = Inv_MovTransitos
+    Observacion = Exp_Observaciones
+    OrdenExteriorDetalle = Inv_OrdenExteriorDetalle
+    OrdenExteriorResumen = Inv_OrdenExteriorResumen
+    OrdenLocalDetalle = Inv_OrdenLocalDetalle
+    OrdenLocalResumen = Inv_OrdenLocalResumen
+    Orden_Repartidor = Exp_Orden_Repartidor
+    OrdenesGeneradas = Com_SugeridoXOrdenesGeneradas
+    Pago_Repartidor = Exp_Pago_Repartidor
+    Pedido = Exp_Pedido
+    PedidoDetalle = Com_PedidoCEDIDetalle
+    PedidoPospuestos = Exp_PedidoPospuesto
+    PedidoResumen = Com_PedidoCEDIResumen
+    PedidosEspEstado = Inv_PedidoEsp_EstadosRE
+    PedidosEspEstadoDE = Inv_PedidoEsp_EstadosDE
+    PedidosEspXProveedor = Inv_PedidoEsp_X_Prov
+    PedidosEspeciales = Com_Pedido_Especiales
+    PedidosPorHora = Exp_PedidoHora
+    PedidosPorZona = Exp_PedidoZona
+    PorBodegaProveedor = Inv_PorBodegaProveedor
+    PrefactXUsuario = Fact_PrefactXUsuario
+    ProduccionXEmpleado = Fact_PV
+    RegFact_ComisionXVend = Incentivos_x_Vendedor
+    RegFact_VentaXTipoImpuesto = Fact_Ventas_Tipo_Impuesto
+    RegFact_VentasMensualesDetallado = Fact_VentasMensualesDetallado
+    RegINV_Regalias = Reporte_Regalias
+    RepPrePrecioPoliticaAsignada = PrePrecio_Politica_Asiganda
+    RepPre_ArticuloXPolitica = PreArticulo_X_Politica
+    RepPre_DiferenciaPrecioArticulo = Dif_Cambio_Precio_Articulo
+    RepPre_PoliticaArticulo = PrePolitica_Articulo
+    RepPre_PoliticaModifica = PrePolitica_Modificada
+    RepPre_PoliticaPrecio = PrePolitica_X_Articulo
+    RepPre_PrecioSinAplicar = PrePrecio_Sin_Aplicar
+    RepartidorHoras = Exp_artidorHora
+    Reporte_EntradaMercaderia_Resumido = EntradaMercaderia_Resumido
+    Reporte_OrdenLocal_Resumido = OrdenLocal_Resumido
+    Reporte_Vale_Pendiente_Cliente = INV_ValePendienteCliente
+    Reporte_VentaCategoriaDomicilio = Fact_Ventas_Categoria_Domicilio
+    Reporte_VentaCategoriaVendedor = Fact_Ventas_Categoria_Vendedor
+    Reporte_VentaDepartamentoNivel = Fact_Ventas_Categoria
+    Reporte_VentasPorArticulo = Fact_Ventas_Categoria_Articulo
+    RetiroDiversificado = Fact_Cierre_Retiro_Caja_Diversificado
+    Rutas = Inv_Rutas
+    Series = Fact_Series
+    Servicio_Externo_Proveedor_Servicio = Fact_Servicio_Externo_Proveedor_Servicio
+    Servicio_Externo_Venta_General = Fact_Servicio_Externo_Venta_General
+    SugeridoDespachoProveedores = Com_SugeridoDespachoProveedores
+    TallerInventario = Inv_Producto_x_Reparar
+    TiempoHora = Exp_TiempoHora
+    TrabajosPendienteEntrega = Inv_Productos_Reparados_No_Entregados
+    UtilidadXArticuloEst = Fact_UtilidadesXArticuloEstad
+    UtilidadXCategoriaEst = Fact_UtilidadesXCategoriaEstad
+    UtilidadXDeptoEst = Fact_UtilidadesXDeptoEstad
+    UtilidadXMarcaEst = Fact_UtilidadesXMarcaEstad
+    UtilidadXMejorArt = Fact_UtilidadesXMejorArt
+    UtilidadXProveedorEst = Fact_UtilidadesXProveedorEstad
+    UtilidadXRuta = Fact_Utilidad_X_Ruta
+    Valuacion_Inventario_Resumen = Valuacion_InventarioResumen
+    VentaCallCenter = Exp_VentaCallCenter
+    VentaXTipoCliente = Fact_VentasXTipoCliente
+    Venta_Servicio = Fact_Venta_Servicio
+    Venta_Top_Empresa = Fact_Venta_Top_Empresa
+    Venta_Top_Sucursal = Fact_Venta_Top_Sucursal
+    VentasConDescuento = Fact_VentasConDescuento
+    VentasPorProveedor = Fact_Ventas_Por_Proveedor
+    VentasPorVendedor = Fact_VentasPorVendedor
+    VentasXArticulo = Fact_VentasXArticulo
+    VentasXCajaSucursal = Fact_VentasXCajaSucursal
+    VentasXCajas = Fact_VentasXCajas
+    VentasXCajero = Fact_VentasXCajero
+    VentasXCajeroCierre = Fact_VentasXCajeroCierre
+    VentasXCajeroDeta = Fact_VentasXCajeroDeta
+    VentasXCajeroDev = Fact_VentasXCajeroDev
+    VentasXCamposPersonalizados = Fact_VentasXCampoCustosPredefinido
+    VentasXCategoria = Fact_VentasXCategoria
+    VentasXCategoriaEst = Fact_VentasXCategoriaEst
+    VentasXClienteArticulo = Fact_VentasXClienteArticulo
+    VentasXDepartamento = Fact_VentasXDepartamento
+    VentasXDepartamentoDeta = Fact_VentasXDepartamentoDeta
+    VentasXDepartamentoGraf = Fact_VentasXDepartamentoGraf
+    VentasXEncuesta = Fact_Encuesta
+    VentasXExistenciaABC = Fact_VentasXExistenciaABC
+    VentasXHora = Fact_VentasXHora
+    VentasXMarca = Fact_VentasXMarca
+    VentasXProveedor = Fact_VentasXProveedor
+    VentasXProveedorDeta = Fact_VentasXProveedorDet
+    VentasXSubcategoria = Fact_VentasXSubcategoria
+    VentasXSucursalDetallado = Fact_Venta_Sucursal_Detallada
+    VentasXSucursalResDia = Fact_VentasXSucursalRes
+    VentasXSucursalResDiaDolar = Fact_VentasXSucursalDolarResum
+    VentasXTipoServicio = Fact_Venta_Tipo_Servicio
+    VentasXVendedor = Fact_VentasXVendedor
+    VentasXVendedorClienteFact = VentasXVendedorXCliente
+    VentasXZona = Fact_VentasXZona
+    Ventas_Existencias = Inv_Ventas_Existencias
+    VentasxImpuesto = Fact_VentasEstadistica_x_Impuestos
+    VentasxSucursalEstGraf = Fact_VentasXSucursalEst
+    VentasxSucursalEstGrafDolar = Fact_VentasXSucursalDolarGraf
+    VentasxTarjetaCaja = Fact_Ventas_x_Tarjeta_x_Caja
+    VentasxTarjetaCajero = Fact_Ventas_x_Tarjeta_x_Cajero_x_Caja
+    ' Reports part 015 (TReport) builds that stand for no member above.
+    Inv_ComprobanteExistencias = 415
+    MetasDetallado = 416
+    PresupuestoXFP = 417
+    SugeridoAComprar = 418
+    SugeridoAPedir = 419
+    SugeridoParaTransferir = 420
+    TallerIngresoCliente = 421
+    UtilidadXPorNiveles = 422
+    VentasXSubcategoriaAE = 423
 End Enum
 
 ''' <summary>
@@ -611,6 +845,10 @@ Public Enum TTipo_FormasPago
     Anticipos = 9
     CoPago = 10
     GiftCard = 11
+    ' Names part 015 (TLealtad, TSincronizacion) uses; the e-wallet commission payment is paid by gift card.
+    Monedero_Electronico = Monedero
+    Cupon_Descuento = Cupones
+    PagoComisionMonedero = GiftCard
 End Enum
 
 ''' <summary>
@@ -696,6 +934,8 @@ Public Enum TTipoRecibo
     TipoCredito = Credito
     ' Part 020: the receipt that opens a register.
     APERTURA_CAJA = 6
+    ' Name part 015 (TFacturacion) uses for the layaway receipt.
+    RECIBO_APARTADO = Apartado
 End Enum
 
 ''' <summary>

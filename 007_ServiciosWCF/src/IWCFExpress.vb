@@ -241,6 +241,7 @@ Public Interface IWCFExpress
     <OperationContract()>
     Function Exp_Repartidor_Update(ByVal pConexion As String, ByVal pDatos As TRegRepartidor) As String
 
+    <OperationContract()>
     Function Exp_Repartidor_Delete(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pCC_Id As Integer, ByVal pRepartidor_Id As Int64) As String
 
     <OperationContract()>

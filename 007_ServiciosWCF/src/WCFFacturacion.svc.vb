@@ -1,6 +1,6 @@
 Imports System.ServiceModel
 Imports System.ServiceModel.Activation
-Imports LD
+Imports WELVAVEX
 
 <AspNetCompatibilityRequirements(RequirementsMode:=AspNetCompatibilityRequirementsMode.Required)>
 Public Class WCFFacturacion

@@ -19,7 +19,7 @@ Public Class WCFSeguridad
         Return composite
     End Function
 
-    Function Seg_Verificar_Licencia(ByVal pEmpresa As Integer, ByVal pSucursal As Integer) As String
+    Function Seg_Verificar_Licencia(ByVal pEmpresa As Integer, ByVal pSucursal As Integer) As String Implements IWCFSeguridad.Seg_Verificar_Licencia
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
 
         Return Tseguridad.Seg_Verificar_Licencia(pEmpresa, pSucursal)
@@ -733,22 +733,22 @@ Public Class WCFSeguridad
 
 #Region "Funciones Sin Servicio"
 
-    Function Seg_Control_Version(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet) As WELVAVEX.AccesoTablas.TRegSegVersion
+    Function Seg_Control_Version(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet) As WELVAVEX.AccesoTablas.TRegSegVersion Implements IWCFSeguridad.Seg_Control_Version
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Control_Version(pModulo_id, pMachineName, pDatos)
     End Function
 
-    Function Seg_Control_Version_Sucursal(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSegVersion
+    Function Seg_Control_Version_Sucursal(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSegVersion Implements IWCFSeguridad.Seg_Control_Version_Sucursal
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Control_Version_Sucursal(pModulo_id, pMachineName, pDatos, pEmp_id, pSuc_id)
     End Function
 
-    Function Seg_Control_Version_Con_Id(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet) As WELVAVEX.AccesoTablas.TRegSegVersion
+    Function Seg_Control_Version_Con_Id(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal pDatos As System.Data.DataSet) As WELVAVEX.AccesoTablas.TRegSegVersion Implements IWCFSeguridad.Seg_Control_Version_Con_Id
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Control_Version_Con_Id(pModulo_id, pMachineName, pDatos)
     End Function
 
-    Function Seg_Control_Version_Sucursal_Con_Id(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal Tabla1 As System.Data.DataTable, ByVal Tabla2 As System.Data.DataTable, ByVal Tabla3 As System.Data.DataTable, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSegVersion
+    Function Seg_Control_Version_Sucursal_Con_Id(ByVal pModulo_id As Integer, ByVal pMachineName As String, ByVal Tabla1 As System.Data.DataTable, ByVal Tabla2 As System.Data.DataTable, ByVal Tabla3 As System.Data.DataTable, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSegVersion Implements IWCFSeguridad.Seg_Control_Version_Sucursal_Con_Id
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
 
         Dim ld_dataset As New DataSet
@@ -760,109 +760,109 @@ Public Class WCFSeguridad
 
     End Function
 
-    Function Seg_Control_Version_Sucursal_Con_Prueba(ByVal pLIsta As System.Collections.Generic.List(Of String)) As WELVAVEX.AccesoTablas.TRegSegVersion
+    Function Seg_Control_Version_Sucursal_Con_Prueba(ByVal pLIsta As System.Collections.Generic.List(Of String)) As WELVAVEX.AccesoTablas.TRegSegVersion Implements IWCFSeguridad.Seg_Control_Version_Sucursal_Con_Prueba
 
 
         Return Nothing
     End Function
 
-    Function Seg_Modulo_Actualizar_Version(ByVal pRegSegModulo As WELVAVEX.AccesoTablas.TRegSegModulo) As String
+    Function Seg_Modulo_Actualizar_Version(ByVal pRegSegModulo As WELVAVEX.AccesoTablas.TRegSegModulo) As String Implements IWCFSeguridad.Seg_Modulo_Actualizar_Version
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_Actualizar_Version(pRegSegModulo)
     End Function
 
-    Function Seg_Modulo_DatosActualizador(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As WELVAVEX.AccesoTablas.TRegDatosActualizador
+    Function Seg_Modulo_DatosActualizador(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As WELVAVEX.AccesoTablas.TRegDatosActualizador Implements IWCFSeguridad.Seg_Modulo_DatosActualizador
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_Datos_Actualizador(pEmp_Id, pSuc_id, pModulo_id)
     End Function
 
-    Function Seg_Modulo_DatosActualiza_LimpiarForzado(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As Boolean
+    Function Seg_Modulo_DatosActualiza_LimpiarForzado(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As Boolean Implements IWCFSeguridad.Seg_Modulo_DatosActualiza_LimpiarForzado
 
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_DatosActualiza_LimpiarForzado(pEmp_Id, pSuc_id, pModulo_id)
     End Function
 
-    Function Seg_Modulo_DatosActualiza_AsignarTodo(ByVal pRegDatosActualizador As WELVAVEX.AccesoTablas.TRegDatosActualizador) As Boolean
+    Function Seg_Modulo_DatosActualiza_AsignarTodo(ByVal pRegDatosActualizador As WELVAVEX.AccesoTablas.TRegDatosActualizador) As Boolean Implements IWCFSeguridad.Seg_Modulo_DatosActualiza_AsignarTodo
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_DatosActualiza_AsignarTodo(pRegDatosActualizador)
     End Function
 
-    Function Seg_Modulo_DatosActualiza_ListSucursal(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegDatosActualizador
+    Function Seg_Modulo_DatosActualiza_ListSucursal(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegDatosActualizador Implements IWCFSeguridad.Seg_Modulo_DatosActualiza_ListSucursal
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_DatosActualiza_ListSucursal(pEmp_Id, pSuc_id)
     End Function
 
-    Function Seg_Modulo_DatosActualiza_AsignarxSucursal(ByVal pRegDatosActualizador As WELVAVEX.AccesoTablas.TRegDatosActualizador) As Boolean
+    Function Seg_Modulo_DatosActualiza_AsignarxSucursal(ByVal pRegDatosActualizador As WELVAVEX.AccesoTablas.TRegDatosActualizador) As Boolean Implements IWCFSeguridad.Seg_Modulo_DatosActualiza_AsignarxSucursal
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_DatosActualiza_AsignarxSucursal(pRegDatosActualizador)
     End Function
 
-    Function Seg_Modulo_DatosActualiza_AsignarForzado(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As Boolean
+    Function Seg_Modulo_DatosActualiza_AsignarForzado(ByVal pEmp_Id As Integer, ByVal pSuc_id As Integer, ByVal pModulo_id As Integer) As Boolean Implements IWCFSeguridad.Seg_Modulo_DatosActualiza_AsignarForzado
 
         Dim Tseguridad = New WELVAVEX.ControlBussness.TSeguridad
         Return Tseguridad.Seg_Modulo_DatosActualiza_AsignarForzado(pEmp_Id, pSuc_id, pModulo_id)
 
     End Function
 
-    Function Msg_Message_Save(ByVal pEmp_ID As Integer, ByVal pSuc_ID As Integer, ByVal pCaja_ID As Integer, ByVal pModulo_Id As Integer, ByVal pFecha As Date, ByVal pCodigo As String, ByVal pDescripcion As String, ByVal pDescripcion_Full As String) As String
+    Function Msg_Message_Save(ByVal pEmp_ID As Integer, ByVal pSuc_ID As Integer, ByVal pCaja_ID As Integer, ByVal pModulo_Id As Integer, ByVal pFecha As Date, ByVal pCodigo As String, ByVal pDescripcion As String, ByVal pDescripcion_Full As String) As String Implements IWCFSeguridad.Msg_Message_Save
         Return (New WELVAVEX.ControlBussness.TCatalogo).Msg_Message_Save(pEmp_ID, pSuc_ID, pCaja_ID, pModulo_Id, pFecha, pCodigo, pDescripcion, pDescripcion_Full)
     End Function
 
-    Function Bitacora_OnLine_Insert(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine, ByVal pPVOffLine As Integer) As String
+    Function Bitacora_OnLine_Insert(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine, ByVal pPVOffLine As Integer) As String Implements IWCFSeguridad.Bitacora_OnLine_Insert
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_Insert(pConexion, pDatos, pPVOffLine, False)
     End Function
 
-    Function Bitacora_OnLine_Insert_ConParam(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine, ByVal pPVOffLine As Integer, ByVal pActivar_Bitacora As Boolean) As String
+    Function Bitacora_OnLine_Insert_ConParam(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine, ByVal pPVOffLine As Integer, ByVal pActivar_Bitacora As Boolean) As String Implements IWCFSeguridad.Bitacora_OnLine_Insert_ConParam
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_Insert(pConexion, pDatos, pPVOffLine, pActivar_Bitacora)
     End Function
 
-    Function Bitacora_OnLine_Update(ByVal pConexion As String, ByVal pDatos As System.Data.DataSet) As String
+    Function Bitacora_OnLine_Update(ByVal pConexion As String, ByVal pDatos As System.Data.DataSet) As String Implements IWCFSeguridad.Bitacora_OnLine_Update
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_Update(pConexion, pDatos)
     End Function
 
-    Function Bitacora_OnLine_Delete(ByVal pConexion As String) As String
+    Function Bitacora_OnLine_Delete(ByVal pConexion As String) As String Implements IWCFSeguridad.Bitacora_OnLine_Delete
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_Delete(pConexion)
     End Function
 
-    Function Bitacora_OnLine_ListKey(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pCaja_Id As Integer) As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine
+    Function Bitacora_OnLine_ListKey(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pCaja_Id As Integer) As WELVAVEX.AccesoTablas.TRegPVBitacoraOnLine Implements IWCFSeguridad.Bitacora_OnLine_ListKey
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_ListKey(pConexion, pEmp_Id, pSuc_Id, pCaja_Id)
     End Function
 
-    Function Bitacora_OnLine_List(ByVal pConexion As String, ByVal pParam As WELVAVEX.AccesoTablas.ParamFilter) As System.Data.DataSet
+    Function Bitacora_OnLine_List(ByVal pConexion As String, ByVal pParam As WELVAVEX.AccesoTablas.ParamFilter) As System.Data.DataSet Implements IWCFSeguridad.Bitacora_OnLine_List
         Return (New WELVAVEX.ControlBussness.TSeguridad).Bitacora_OnLine_List(pConexion, pParam)
     End Function
 
-    Function Sucursal_OffLine_Insert(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSucursalOffLine) As String
+    Function Sucursal_OffLine_Insert(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSucursalOffLine) As String Implements IWCFSeguridad.Sucursal_OffLine_Insert
         Return (New WELVAVEX.ControlBussness.TSeguridad).Sucursal_OffLine_Insert(pConexion, pDatos)
     End Function
 
-    Function Sucursal_OffLine_Update(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSucursalOffLine) As String
+    Function Sucursal_OffLine_Update(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSucursalOffLine) As String Implements IWCFSeguridad.Sucursal_OffLine_Update
         Return (New WELVAVEX.ControlBussness.TSeguridad).Sucursal_OffLine_Update(pConexion, pDatos)
     End Function
 
-    Function Sucursal_OffLine_Delete(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As String
+    Function Sucursal_OffLine_Delete(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As String Implements IWCFSeguridad.Sucursal_OffLine_Delete
         Return (New WELVAVEX.ControlBussness.TSeguridad).Sucursal_OffLine_Delete(pConexion, pEmp_id, pSuc_id)
     End Function
 
-    Function Sucursal_OffLine_ListKey(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSucursalOffLine
+    Function Sucursal_OffLine_ListKey(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer) As WELVAVEX.AccesoTablas.TRegSucursalOffLine Implements IWCFSeguridad.Sucursal_OffLine_ListKey
         Return (New WELVAVEX.ControlBussness.TSeguridad).Sucursal_OffLine_ListKey(pConexion, pEmp_id, pSuc_id)
     End Function
 
-    Function Sucursal_OffLine_List(ByVal pConexion As String, ByVal pParam As WELVAVEX.AccesoTablas.ParamFilter) As System.Data.DataSet
+    Function Sucursal_OffLine_List(ByVal pConexion As String, ByVal pParam As WELVAVEX.AccesoTablas.ParamFilter) As System.Data.DataSet Implements IWCFSeguridad.Sucursal_OffLine_List
         Return (New WELVAVEX.ControlBussness.TSeguridad).Sucursal_OffLine_List(pConexion, pParam)
     End Function
 
-    Function ConsultaSucursalOffline(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer) As Boolean
+    Function ConsultaSucursalOffline(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer) As Boolean Implements IWCFSeguridad.ConsultaSucursalOffline
         Return (New WELVAVEX.ControlBussness.TSeguridad).ConsultaSucursalOffline(pConexion, pEmp_Id, pSuc_Id)
     End Function
 
-    Function Seguridad_Eco() As Boolean
+    Function Seguridad_Eco() As Boolean Implements IWCFSeguridad.Seguridad_Eco
 
         Return (New WELVAVEX.ControlBussness.TSeguridad).Seguridad_Eco
 
     End Function
 
-    Function Seg_Usuario_Login_HandHeld(ByVal pCadena As String) As String
+    Function Seg_Usuario_Login_HandHeld(ByVal pCadena As String) As String Implements IWCFSeguridad.Seg_Usuario_Login_HandHeld
         '21/01/2021 Creada para HandingHelp
         Dim LResultado As String = ""
         Try
@@ -892,7 +892,7 @@ Public Class WCFSeguridad
         End Try
 
     End Function
-    Function Health_Check() As String
+    Function Health_Check() As String Implements IWCFSeguridad.Health_Check
         Dim LResultado As String = ""
         Dim ldTseguridad As New WELVAVEX.ControlBussness.TSeguridad
 
@@ -906,7 +906,7 @@ Public Class WCFSeguridad
 
     End Function
 
-    Function Seg_Usuario_Login_App(ByVal pModulo As Integer, ByVal pLogin As String, ByVal pPassword As String) As String
+    Function Seg_Usuario_Login_App(ByVal pModulo As Integer, ByVal pLogin As String, ByVal pPassword As String) As String Implements IWCFSeguridad.Seg_Usuario_Login_App
         '21/01/2021 Creada para HandingHelp
         Dim LResultado As String = ""
         Try
@@ -931,7 +931,7 @@ Public Class WCFSeguridad
 
     End Function
 
-    Function URL_Dashboard_App() As String
+    Function URL_Dashboard_App() As String Implements IWCFSeguridad.URL_Dashboard_App
         Dim TCatalogo As WELVAVEX.ControlBussness.TCatalogo = New WELVAVEX.ControlBussness.TCatalogo
         Dim RegParamGenerales As New WELVAVEX.AccesoTablas.TRegParamGenerales
         Dim Resultado As String = ""
@@ -949,28 +949,28 @@ Public Class WCFSeguridad
         Return Resultado
     End Function
 
-    Function Seg_Usuario_Valida_Huella(ByVal pConexion As String, ByVal pHandleToInt32 As Integer, ByVal pTipoLector As Integer, ByVal pHuella2 As String, Optional ByVal pHuella As String = "") As WELVAVEX.AccesoTablas.TRegHuellaDigital
+    Function Seg_Usuario_Valida_Huella(ByVal pConexion As String, ByVal pHandleToInt32 As Integer, ByVal pTipoLector As Integer, ByVal pHuella2 As String, Optional ByVal pHuella As String = "") As WELVAVEX.AccesoTablas.TRegHuellaDigital Implements IWCFSeguridad.Seg_Usuario_Valida_Huella
         Return (New WELVAVEX.ControlBussness.TSeguridad).Seg_Usuario_Valida_Huella(pConexion, pHandleToInt32, pTipoLector, pHuella2, pHuella)
     End Function
 
-    Function Empleado_Valida_Huella(ByVal pConexion As String, ByVal pHandleToInt32 As Integer, ByVal pTipoLector As Integer, ByVal pHuella2 As String, Optional ByVal pHuella As String = "") As WELVAVEX.AccesoTablas.TRegHuellaDigital
+    Function Empleado_Valida_Huella(ByVal pConexion As String, ByVal pHandleToInt32 As Integer, ByVal pTipoLector As Integer, ByVal pHuella2 As String, Optional ByVal pHuella As String = "") As WELVAVEX.AccesoTablas.TRegHuellaDigital Implements IWCFSeguridad.Empleado_Valida_Huella
         Return (New WELVAVEX.ControlBussness.TSeguridad).Empleado_Valida_Huella(pConexion, pHandleToInt32, pTipoLector, pHuella2, pHuella)
     End Function
 
-    Function Seg_Usuario_Actualizar_Huellas(ByVal pConexion As String, ByVal pHuellaD As String) As String
+    Function Seg_Usuario_Actualizar_Huellas(ByVal pConexion As String, ByVal pHuellaD As String) As String Implements IWCFSeguridad.Seg_Usuario_Actualizar_Huellas
         Return (New WELVAVEX.ControlBussness.TSeguridad).Seg_Usuario_Actualiza_Huellas(pConexion, pHuellaD)
     End Function
 
-    Function Seg_Empleado_Actualizar_Huellas(ByVal pConexion As String, ByVal pHuellaD As String) As String
+    Function Seg_Empleado_Actualizar_Huellas(ByVal pConexion As String, ByVal pHuellaD As String) As String Implements IWCFSeguridad.Seg_Empleado_Actualizar_Huellas
         Return (New WELVAVEX.ControlBussness.TSeguridad).Seg_Empleado_Actualiza_Huellas(pConexion, pHuellaD)
     End Function
 
     'SC-10645
-    Function Seg_Valida_Huella_Empleado(ByVal pConexion As String, ByVal pHuella As String) As WELVAVEX.AccesoTablas.TRegHuellaDigital
+    Function Seg_Valida_Huella_Empleado(ByVal pConexion As String, ByVal pHuella As String) As WELVAVEX.AccesoTablas.TRegHuellaDigital Implements IWCFSeguridad.Seg_Valida_Huella_Empleado
         Return (New WELVAVEX.ControlBussness.TSeguridad).Valida_Huella_Empleado(pConexion, pHuella)
     End Function
 
-    Function LDCODE_Validar_Codigo_Switch_Autonomo_Tradicional(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pUsuario_Cajero As Integer, ByVal pDF_Id As Integer) As String
+    Function LDCODE_Validar_Codigo_Switch_Autonomo_Tradicional(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pUsuario_Cajero As Integer, ByVal pDF_Id As Integer) As String Implements IWCFSeguridad.LDCODE_Validar_Codigo_Switch_Autonomo_Tradicional
         Return (New WELVAVEX.ControlBussness.TSeguridad).LDCODE_Validar_Codigo_Switch_Autonomo_Tradicional(pConexion, pEmp_Id, pSuc_Id, pUsuario_Cajero, pDF_Id)
     End Function
 

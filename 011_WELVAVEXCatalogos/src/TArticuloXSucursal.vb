@@ -277,4 +277,35 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
         End Try
     End Function
 
+    ''' <summary>
+    ''' The discount percentage the branch in Col (Emp_Id, Suc_Id) gives pArticulo: the greater of
+    ''' AxS_Porc_Descuento and AxS_Descuento on its ArticuloXSucursal row. 0 when the article has no
+    ''' row there or the read fails (the failure is logged and left in MSG_Error).
+    ''' </summary>
+    Public Function Articulo_Obtener_Mejor_Descuento(ByVal pArticulo As String) As Double
+        Try
+            Dim Q As New TQuery(_Transaccion.Conexion)
+            Q.Selected(New TField("A", "AxS_Porc_Descuento"))
+            Q.Selected(New TField("A", "AxS_Descuento"))
+            Q.From(New TFrom("Articulo_x_Sucursal", "A", True))
+            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo))
+            If Not Q.Open Then
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Q.MSG_Error, "Articulo_Obtener_Mejor_Descuento")
+                _MsgError = Q.MSG_Error
+                Return 0
+            End If
+            If Q.RowCount <= 0 Then Return 0
+            Dim rRow As DataRow = Q.Data.Rows(0)
+            Dim dPorcentaje As Double = If(IsDBNull(rRow("AxS_Porc_Descuento")), 0, CDbl(rRow("AxS_Porc_Descuento")))
+            Dim dDescuento As Double = If(IsDBNull(rRow("AxS_Descuento")), 0, CDbl(rRow("AxS_Descuento")))
+            Return Math.Max(dPorcentaje, dDescuento)
+        Catch ex As Exception
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return 0
+        End Try
+    End Function
+
 End Class

@@ -122,11 +122,15 @@ End Class
 
 Partial Public Class TSucursal
     Public Function Lista_Todas_Activas_x_Cadena() As List(Of TRegSucursal)
-        Return Lista(New ParamFilter With {.Empresa = _Cols.Emp_Id, .Cadena = _Cols.Cadena_Id, .Activo = True})
+        Return Lista(New ParamFilter With {.Empresa = _Cols.Emp_Id}).FindAll(Function(s) s.Activo AndAlso s.Cadena_Id = _Cols.Cadena_Id)
     End Function
 
+    ' The user's branches as List_ALL gives them, CEDIs and the others together.
     Public Function List_ALL_Con_Cedis(ByVal Param As ParamFilter) As List(Of TRegSucursal)
-        Return Lista(Param)
+        Param.EsCedi = False : Dim r = List_ALL(Param)
+        Param.EsCedi = True : Dim c = List_ALL(Param)
+        If r Is Nothing OrElse c Is Nothing Then Return Nothing
+        Return r.Concat(c).OrderBy(Function(s) s.Nombre).ToList
     End Function
 
     Public Function Lista_Sucursales_Cedis(ByVal Param As ParamFilter) As List(Of TRegSucursal)
@@ -144,8 +148,16 @@ Partial Public Class TSucursal
         Return Lista(Param)
     End Function
 
+    ' The branches of Lista assigned to user Param.Id in Seg_Sucursal_x_Usuario.
     Public Function ListaXUsuario_Entrada_Inv(ByVal Param As ParamFilter) As List(Of TRegSucursal)
-        Return Lista(Param)
+        Dim q As New TQuery(_Transaccion.Conexion)
+        q.Selected(New TField("A", "Suc_Id"))
+        q.From(New TFrom("Seg_Sucursal_x_Usuario", "A", True))
+        q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+        q.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+        If Not Cargar(Me, q, _Data, _MsgError, "ListaXUsuario_Entrada_Inv") Then Return Nothing
+        Dim ids = (From f As DataRow In _Data.Tables(0).Rows Select CInt(f("Suc_Id"))).ToList
+        Return Lista(New ParamFilter With {.Empresa = Param.Empresa}).FindAll(Function(s) ids.Contains(s.Suc_Id))
     End Function
 
     ' The company's branches with the levels 1 to 4 of their location.
@@ -360,8 +372,11 @@ Partial Public Class TBodega
 End Class
 
 Partial Public Class TTarjeta
+    ' ListaTarjetaActivaxAutorizador's cards as records.
     Public Function ListaTarjetaActivaxAutorizadorLista(ByVal Param As ParamFilter) As List(Of TRegTarjeta)
-        Return Lista(Param)
+        If Not ListaTarjetaActivaxAutorizador(Param) Then Return Nothing
+        Return (From f As DataRow In _Data.Tables(0).Rows
+                Select New TRegTarjeta With {.Emp_Id = Param.Empresa, .Tarjeta_Id = f("Id"), .Nombre = f("Nombre").ToString, .Activa = Param.Activo}).ToList
     End Function
 End Class
 
@@ -612,8 +627,22 @@ Partial Public Class TPVAlertaArticulo
 End Class
 
 Partial Public Class TProveedor
+    ' Inserts the supplier; with pAsociarAgencia also its agency (the supplier's own data), and with
+    ' pAsociarAgenciaSucursal that agency for every branch of the company.
     Public Function Insert_Con_Agencia_Prov_Suc(ByVal pAsociarAgencia As Boolean, ByVal pAsociarAgenciaSucursal As Boolean) As Boolean
-        Return Insert()
+        If Not Insert() Then Return False
+        If Not pAsociarAgencia Then Return True
+        Dim ag As New TProveedorAgencia(_Transaccion.Conexion)
+        ag.Col = New TRegProveedorAgencia With {.Emp_Id = _Cols.Emp_Id, .Prov_Id = _Cols.Prov_Id, .Nombre = _Cols.Nombre, .Cedula = _Cols.Cedula,
+            .Direccion = _Cols.Direccion, .Email = _Cols.Email, .Fax = _Cols.Fax, .Telefono = _Cols.Telefono}
+        If Not ag.Insert() Then _MsgError = ag.MSG_Error : Return False
+        If Not pAsociarAgenciaSucursal Then Return True
+        For Each suc In New TSucursal(_Transaccion.Conexion).Lista(New ParamFilter With {.Empresa = _Cols.Emp_Id})
+            Dim axs As New TProveedorAgenciaXSucursal(_Transaccion.Conexion)
+            axs.Col = New TRegProveedorAgenciaXSucursal With {.Emp_Id = _Cols.Emp_Id, .Suc_Id = suc.Suc_Id, .Prov_Id = _Cols.Prov_Id, .Agencia_Id = ag.Col.Agencia_Id}
+            If Not axs.Insert() Then _MsgError = axs.MSG_Error : Return False
+        Next
+        Return True
     End Function
 End Class
 

@@ -662,4 +662,37 @@ Public Class TsckTarjeta_Autorizada
         End Try
     End Function
 
+    ''' <summary>
+    ''' Lista_Voucher for one register: the card authorizer is the one autorizador_x_caja assigns
+    ''' to pCaja_Id in that branch (the first when several). pConexion is the caller's context.
+    ''' A register with no authorizer gives False with the reason in MSG_Error.
+    ''' </summary>
+    Public Function Lista_Voucher(pConexion As String, pEmp_Id As Integer, pSucursal As Integer, pCaja_Id As Integer,
+                                  pBusqueda As Integer, pFactura As Integer, pReferencia As String,
+                                  pFechaDesde As String, pFechaHasta As String) As Boolean
+        Try
+            Dim qryAutorizador As New TQuery(_Transaccion.Conexion)
+            qryAutorizador.Selected(New TField("C", "Autorizador_Id"))
+            qryAutorizador.From(New TFrom("autorizador_x_caja", "C", True))
+            qryAutorizador.Where(New TField("C", "Emp_Id"), , New TValue(pEmp_Id))
+            qryAutorizador.Where(New TField("C", "Suc_Id"), , New TValue(pSucursal))
+            qryAutorizador.Where(New TField("C", "Caja_Id"), , New TValue(pCaja_Id))
+            If Not qryAutorizador.Open Then
+                Save_Msg(Me, qryAutorizador.MSG_Error, "Lista Voucher")
+                _MsgError = qryAutorizador.MSG_Error
+                Return False
+            End If
+            If qryAutorizador.RowCount <= 0 Then
+                _MsgError = "La caja no tiene autorizador asignado"
+                Return False
+            End If
+            Return Lista_Voucher(pEmp_Id, pSucursal, pBusqueda, pFactura, pReferencia, pFechaDesde, pFechaHasta,
+                                 CInt(qryAutorizador.Data.Rows(0).Item("Autorizador_Id")))
+        Catch ex As Exception
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
+        End Try
+    End Function
+
 End Class

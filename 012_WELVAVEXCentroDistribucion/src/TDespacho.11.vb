@@ -1,5 +1,5 @@
 Imports WELVAVEX.AccesoDatos
-Imports LD.MENSAJES
+Imports WELVAVEX.MENSAJES
 
 
 Partial Public Class TDespacho

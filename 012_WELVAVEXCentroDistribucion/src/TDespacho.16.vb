@@ -33,21 +33,21 @@ Partial Public Class TDespacho
    ' printer already has a row matching every key column below.
    Exist.NotExits = True
    Exist.From(New TFrom("Inv_Cola_Picking_Impresor", "B", True))
-   Exist.Where(New TField("B", "Emp_Id"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-   Exist.Where(New TField("B", "Suc_Id"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
-   Exist.Where(New TField("B", "Cedi_Id"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
-   Exist.Where(New TField("B", "Caja_id"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
-   Exist.Where(New TField("B", "Cola_TipoDoc"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Cola_TipoDoc"))
-   Exist.Where(New TField("B", "Cola_Origen"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Cola_Origen"))
-   Exist.Where(New TField("B", "Pedido_Id"), Comparar:=OperadoresFiltros.Igual, New TField("A", "Pedido_Id"))
+   Exist.Where(New TField("B", "Emp_Id"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+   Exist.Where(New TField("B", "Suc_Id"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+   Exist.Where(New TField("B", "Cedi_Id"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
+   Exist.Where(New TField("B", "Caja_id"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+   Exist.Where(New TField("B", "Cola_TipoDoc"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Cola_TipoDoc"))
+   Exist.Where(New TField("B", "Cola_Origen"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Cola_Origen"))
+   Exist.Where(New TField("B", "Pedido_Id"), Comparacion:=OperadoresFiltros.Igual, New TField("A", "Pedido_Id"))
    ' The filter is per printer, so a row handled by one printer is still returned for any other
    ' printer.
-   Exist.Where(New TField("B", "Impresor_id"), Comparar:=OperadoresFiltros.Igual, New TValue(pImpresor_id))
-   rs.Where(New TField("A", "Emp_Id"), Comparar:=OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+   Exist.Where(New TField("B", "Impresor_id"), Comparacion:=OperadoresFiltros.Igual, New TValue(pImpresor_id))
+   rs.Where(New TField("A", "Emp_Id"), Comparacion:=OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
    ' Queue rows with Suc_Id 0 are never sent.
-   rs.Where(New TField("A", "Suc_Id"), Comparar:=OperadoresFiltros.Diferente, New TValue(0))
-   rs.Where(New TField("A", "Cedi_Id"), Comparar:=OperadoresFiltros.Igual, New TValue(Col.CEDI_Id))
-   rs.Where(New TField("A", "Cola_Origen"), Comparar:=OperadoresFiltros.Igual, New TValue(pCola_Origen))
+   rs.Where(New TField("A", "Suc_Id"), Comparacion:=OperadoresFiltros.Diferente, New TValue(0))
+   rs.Where(New TField("A", "Cedi_Id"), Comparacion:=OperadoresFiltros.Igual, New TValue(Col.CEDI_Id))
+   rs.Where(New TField("A", "Cola_Origen"), Comparacion:=OperadoresFiltros.Igual, New TValue(pCola_Origen))
    rs.AndExits(Exist)
    ' Ascending Consecutivo sends orders to print in queue order.
    rs.OrdenBy("A", "Consecutivo", TipoOrden.Ascending)
@@ -171,12 +171,12 @@ Partial Public Class TDespacho
   Try
    Dim DeleteDetalleLote As New TDelete(Me._Transaccion.Conexion)
    DeleteDetalleLote.Table = "INV_Despacho_Detalle_Lote"
-   DeleteDetalleLote.Where(New TField("Emp_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.Emp_Id))
-   DeleteDetalleLote.Where(New TField("Cedi_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.Cedi_Id))
-   DeleteDetalleLote.Where(New TField("Suc_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.Suc_Id))
-   DeleteDetalleLote.Where(New TField("Pedido_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.Pedido_Id))
-   DeleteDetalleLote.Where(New TField("SubPedido_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.SubPedido_Id))
-   DeleteDetalleLote.Where(New TField("Articulo_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(Me._ColsDetalleLote.Articulo_Id))
+   DeleteDetalleLote.Where(New TField("Emp_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.Emp_Id))
+   DeleteDetalleLote.Where(New TField("Cedi_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.Cedi_Id))
+   DeleteDetalleLote.Where(New TField("Suc_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.Suc_Id))
+   DeleteDetalleLote.Where(New TField("Pedido_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.Pedido_Id))
+   DeleteDetalleLote.Where(New TField("SubPedido_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.SubPedido_Id))
+   DeleteDetalleLote.Where(New TField("Articulo_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(Me._ColsDetalleLote.Articulo_Id))
    If Not DeleteDetalleLote.Execute Then
     Throw New Exception(DeleteDetalleLote.MSG_Error)
    End If
@@ -208,11 +208,11 @@ Partial Public Class TDespacho
     Dim qDespacho As New TInsert(_Transaccion.Conexion)
 
     qDelete.Table = "Inv_Despacho_Detalle_Lote"
-    qDelete.Where(New TField("Emp_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(_Cols.Emp_Id))
-    qDelete.Where(New TField("Suc_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(_Cols.Suc_Id))
-    qDelete.Where(New TField("Cedi_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(_Cols.CEDI_Id))
-    qDelete.Where(New TField("Pedido_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(_Cols.Pedido_Id))
-    qDelete.Where(New TField("SubPedido_Id"), Comparar:=OperadoresFiltros.Igual, valor:=New TValue(_Cols.SubPedido_Id))
+    qDelete.Where(New TField("Emp_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(_Cols.Emp_Id))
+    qDelete.Where(New TField("Suc_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(_Cols.Suc_Id))
+    qDelete.Where(New TField("Cedi_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(_Cols.CEDI_Id))
+    qDelete.Where(New TField("Pedido_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(_Cols.Pedido_Id))
+    qDelete.Where(New TField("SubPedido_Id"), Comparacion:=OperadoresFiltros.Igual, Valor2:=New TValue(_Cols.SubPedido_Id))
 
       ' With an empty Detalle_Lote table the delete still runs, which leaves the sub-order with
       ' no lot rows.

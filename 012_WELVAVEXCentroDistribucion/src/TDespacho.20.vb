@@ -159,19 +159,19 @@ Partial Public Class TDespacho
                 _Factura.FormaPago.Rows.Add(rFormaPago)
                 ' Efectivo Cheque Tarjeta Cupon
                 Select Case lFormaPago.Item("Tipo_Id")
-                    Case FormasPago.FP_Cheque
+                    Case FormasPago.Cheque
                         fEncabezado.Item("FP_Cheque") += mTotalFP
-                    Case FormasPago.FP_Cupon
+                    Case FormasPago.Cupones
                         fEncabezado.Item("FP_Cupon") += mTotalFP
-                    Case FormasPago.FP_Efectivo
+                    Case FormasPago.Efectivo
                         fEncabezado.Item("FP_Efectivo") += mTotalFP
-                    Case FormasPago.FP_Monedero
+                    Case FormasPago.Monedero
                         fEncabezado.Item("FP_Monedero") += mTotalFP
-                    Case FormasPago.FP_NotaCredito
+                    Case FormasPago.NotaCredito
                         fEncabezado.Item("FP_NotaCredito") += mTotalFP
-                    Case FormasPago.FP_Puntos
+                    Case FormasPago.Puntos
                         fEncabezado.Item("FP_Puntos") += mTotalFP
-                    Case FormasPago.FP_Tarjeta
+                    Case FormasPago.Tarjeta
                         fEncabezado.Item("FP_Tarjeta") += mTotalFP
                 End Select
 

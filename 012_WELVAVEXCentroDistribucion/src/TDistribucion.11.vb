@@ -108,7 +108,7 @@ Partial Public Class TDistribucion
 
                 Dim _CPrefact_Prof As TPrefacProforma = New TPrefacProforma(_Transaccion.Conexion)
                 _CPrefact_Prof.Data = _Ds
-                _CPrefact_Prof.Col.Tipo = tipoFactura.Normal
+                _CPrefact_Prof.Col.Tipo = tipoFactura.Prefactura
 
                 If Not _CPrefact_Prof.Insertar_Distribucion() Then
                     _MsgError = _CPrefact_Prof.MSG_Error

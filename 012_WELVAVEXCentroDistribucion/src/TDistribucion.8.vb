@@ -31,18 +31,18 @@ Partial Public Class TDistribucion
 
 
             'relaciones entre fuentes de datos
-            xConsulta.Where(New TField("A", "Emp_Id"), pValue:=New TValue(pParam.Empresa))
-            xConsulta.Where(New TField("A", "Suc_Id"), pValue:=New TValue(pParam.Sucursal))
-            xConsulta.Where(New TField("A", "Dist_ID"), pValue:=New TValue(pParam.DistribucionID))
+            xConsulta.Where(New TField("A", "Emp_Id"), Valor2:=New TValue(pParam.Empresa))
+            xConsulta.Where(New TField("A", "Suc_Id"), Valor2:=New TValue(pParam.Sucursal))
+            xConsulta.Where(New TField("A", "Dist_ID"), Valor2:=New TValue(pParam.DistribucionID))
             ' Only detail rows with Tipo 1 are read, so other rows of the same distribution never
             ' reach the client list.
-            xConsulta.Where(New TField("A", "Tipo"), pValue:=New TValue(1))
+            xConsulta.Where(New TField("A", "Tipo"), Valor2:=New TValue(1))
 
             'condiciones
-            xConsulta.Where(New TField("B", "Emp_Id"), pValue:=New TField("A", "Emp_Id"))
+            xConsulta.Where(New TField("B", "Emp_Id"), Valor2:=New TField("A", "Emp_Id"))
             ' The client is linked through Destino in the WHERE clause, so a detail row with no
             ' matching client in the same company is dropped rather than returned without a name.
-            xConsulta.Where(New TField("B", "Cliente_ID"), pValue:=New TField("A", "Destino"))
+            xConsulta.Where(New TField("B", "Cliente_ID"), Valor2:=New TField("A", "Destino"))
 
 
             If xConsulta.Open Then
@@ -87,50 +87,50 @@ Partial Public Class TDistribucion
                 xTabla = "Boleta_Exterior_Detalle_Hist"
             End If
 
-            Dim xJoinExistXBodega As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:="Articulo_x_Bodega", pAlias:="B")
-            xJoinExistXBodega.Where(New TField("B", "Emp_Id"), pValue:=New TField("A", "Emp_Id"))
-            xJoinExistXBodega.Where(New TField("B", "Suc_Id"), pValue:=New TField("A", "Suc_Id"))
+            Dim xJoinExistXBodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "B")
+            xJoinExistXBodega.Where(New TField("B", "Emp_Id"), Valor2:=New TField("A", "Emp_Id"))
+            xJoinExistXBodega.Where(New TField("B", "Suc_Id"), Valor2:=New TField("A", "Suc_Id"))
             ' Blank article ids are excluded from the per-warehouse rows.
-            xJoinExistXBodega.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Diferente, pValue:=New TValue(""))
+            xJoinExistXBodega.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Diferente, Valor2:=New TValue(""))
 
-            Dim xJoinArticuloXCompra As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:="Articulo_x_Compra", pAlias:="C")
-            xJoinArticuloXCompra.Where(New TField("C", "Emp_Id"), pValue:=New TField("A", "Emp_Id"))
-            xJoinArticuloXCompra.Where(New TField("C", "Suc_Id"), pValue:=New TField("A", "Suc_Id"))
-            xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), pValue:=New TField("B", "Articulo_Id"))
-            xJoinArticuloXCompra.Where(New TField("C", "Bodega_Id"), pValue:=New TField("B", "Bodega_Id"))
-            xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Diferente, pValue:=New TValue(""))
+            Dim xJoinArticuloXCompra As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "C")
+            xJoinArticuloXCompra.Where(New TField("C", "Emp_Id"), Valor2:=New TField("A", "Emp_Id"))
+            xJoinArticuloXCompra.Where(New TField("C", "Suc_Id"), Valor2:=New TField("A", "Suc_Id"))
+            xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), Valor2:=New TField("B", "Articulo_Id"))
+            xJoinArticuloXCompra.Where(New TField("C", "Bodega_Id"), Valor2:=New TField("B", "Bodega_Id"))
+            xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Diferente, Valor2:=New TValue(""))
 
-            Dim xJoinDetalleBoleta As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:=xTabla, pAlias:="D")
-            xJoinDetalleBoleta.Where(New TField("D", "Emp_Id"), pValue:=New TField("B", "Emp_Id"))
-            xJoinDetalleBoleta.Where(New TField("D", "Articulo_Id"), pValue:=New TField("B", "Articulo_Id"))
+            Dim xJoinDetalleBoleta As New TJoin(TTipoJoin.LeftJoin, xTabla, "D")
+            xJoinDetalleBoleta.Where(New TField("D", "Emp_Id"), Valor2:=New TField("B", "Emp_Id"))
+            xJoinDetalleBoleta.Where(New TField("D", "Articulo_Id"), Valor2:=New TField("B", "Articulo_Id"))
 
             'Este join permite saber cual es la bodega temporal
-            Dim xJoinParametros As New TJoin(pJoin:=TTipoJoin.InnerJoin, pDataSource:="Parametro_Sucursal", pAlias:="P")
+            Dim xJoinParametros As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P")
             ' The inner join keeps only branches that have a Bodega_RecepcionMercaderia parameter.
             ' Its value is cast to an integer so it can be compared with B.Bodega_Id.
-            xJoinParametros.Where(New TField("S", "Emp_Id"), pValue:=New TField("P", "Emp_Id"))
-            xJoinParametros.Where(New TField("S", "Suc_Id"), pValue:=New TField("P", "Suc_Id"))
-            xJoinParametros.Where(New TField("P", "Parametro_Nombre"), pValue:=New TValue("Bodega_RecepcionMercaderia"))
+            xJoinParametros.Where(New TField("S", "Emp_Id"), Valor2:=New TField("P", "Emp_Id"))
+            xJoinParametros.Where(New TField("S", "Suc_Id"), Valor2:=New TField("P", "Suc_Id"))
+            xJoinParametros.Where(New TField("P", "Parametro_Nombre"), Valor2:=New TValue("Bodega_RecepcionMercaderia"))
 
             Dim xConsultaJoinSucursalParametro As New TQuery(_Transaccion.Conexion)
             xConsultaJoinSucursalParametro.Selected(New TField("S", "Emp_Id", "Emp_Id"))
             xConsultaJoinSucursalParametro.Selected(New TField("S", "Suc_Id", "Suc_Id"))
-            xConsultaJoinSucursalParametro.Selected(New TCast(pExpresion:=New TField("P", "Parametro_Valor"), pTypeField:=TypeField.EntInt, pAlias:="Bodega_Id"))
-            xConsultaJoinSucursalParametro.From(New TFrom(pDataSource:="Sucursal", pAlias:="S"))
-            xConsultaJoinSucursalParametro.From(pFrom:=xJoinParametros)
+            xConsultaJoinSucursalParametro.Selected(New TCast(New TField("P", "Parametro_Valor"), TypeField.EntInt, "Bodega_Id"))
+            xConsultaJoinSucursalParametro.From(New TFrom("Sucursal", "S"))
+            xConsultaJoinSucursalParametro.From(xJoinParametros)
 
-            Dim xJoinBodegaTemporal As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:=xConsultaJoinSucursalParametro, pAlias:="JSP")
-            xJoinBodegaTemporal.Where(New TField("B", "Emp_Id"), pValue:=New TField("JSP", "Emp_Id"))
-            xJoinBodegaTemporal.Where(New TField("B", "Suc_Id"), pValue:=New TField("JSP", "Suc_Id"))
-            xJoinBodegaTemporal.Where(New TField("B", "Bodega_Id"), pValue:=New TField("JSP", "Bodega_Id"))
+            Dim xJoinBodegaTemporal As New TJoin(TTipoJoin.LeftJoin, xConsultaJoinSucursalParametro, "JSP")
+            xJoinBodegaTemporal.Where(New TField("B", "Emp_Id"), Valor2:=New TField("JSP", "Emp_Id"))
+            xJoinBodegaTemporal.Where(New TField("B", "Suc_Id"), Valor2:=New TField("JSP", "Suc_Id"))
+            xJoinBodegaTemporal.Where(New TField("B", "Bodega_Id"), Valor2:=New TField("JSP", "Bodega_Id"))
 
 
-            xConsulta.Selected(New TCast(pExpresion:=New TField("A", "Suc_Id"), pTypeField:=TypeField.EntBig, pAlias:="ID"))
+            xConsulta.Selected(New TCast(New TField("A", "Suc_Id"), TypeField.EntBig, "ID"))
             xConsulta.Selected(New TField("A", "Suc_Nombre", "Nombre"))
             xConsulta.Selected(New TField("B", "Articulo_id", "Articulo"))
             xConsulta.Selected(New TValue(0, "Cantidad"))
-            xConsulta.Selected(New TSum(pField:=New TField("C", "AxC_Existencia_Total"), pAlias:="Existencia"))
-            xConsulta.Selected(New TMax(pField:=New TField("C", "AxC_Promedio_Diario"), pAlias:="PVD"))
+            xConsulta.Selected(New TSum(New TField("C", "AxC_Existencia_Total"), "Existencia"))
+            xConsulta.Selected(New TMax(New TField("C", "AxC_Promedio_Diario"), "PVD"))
 
             'fuentes de datos
             xConsulta.From(New TFrom("Sucursal", "A"))
@@ -141,14 +141,14 @@ Partial Public Class TDistribucion
 
 
             'relaciones entre fuentes de datos
-            xConsulta.Where(New TField("A", "Emp_Id"), pValue:=New TValue(pParam.Empresa))
+            xConsulta.Where(New TField("A", "Emp_Id"), Valor2:=New TValue(pParam.Empresa))
             ' These filters on D sit in the WHERE clause, so a branch only appears for articles
             ' that are on this slip in this warehouse, despite the left join.
-            xConsulta.Where(New TField("D", "Suc_id"), pValue:=New TValue(pParam.Sucursal))
+            xConsulta.Where(New TField("D", "Suc_id"), Valor2:=New TValue(pParam.Sucursal))
             ' The centre itself is left out, so only the other branches are listed.
-            xConsulta.Where(New TField("A", "Suc_id"), OperadoresFiltros.Diferente, pValue:=New TValue(pParam.Sucursal))
-            xConsulta.Where(New TField("D", "Boleta_id"), pValue:=New TValue(pParam.DocId))
-            xConsulta.Where(New TField("D", "Bodega_id"), pValue:=New TValue(pParam.Bodega))
+            xConsulta.Where(New TField("A", "Suc_id"), OperadoresFiltros.Diferente, Valor2:=New TValue(pParam.Sucursal))
+            xConsulta.Where(New TField("D", "Boleta_id"), Valor2:=New TValue(pParam.DocId))
+            xConsulta.Where(New TField("D", "Bodega_id"), Valor2:=New TValue(pParam.Bodega))
 
 
             If xConsulta.Open Then
@@ -191,25 +191,25 @@ Partial Public Class TDistribucion
             End If
 
             'Join para tener la sucursal
-            Dim xJoinSucursales As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:="Sucursal_x_Cedi", pAlias:="D")
-            xJoinSucursales.Where(New TField("A", "Emp_Id"), pValue:=New TField("D", "Emp_Id"))
+            Dim xJoinSucursales As New TJoin(TTipoJoin.LeftJoin, "Sucursal_x_Cedi", "D")
+            xJoinSucursales.Where(New TField("A", "Emp_Id"), Valor2:=New TField("D", "Emp_Id"))
             ' Only branches registered under this centre (Cedi_Id equal to the current branch) are
             ' joined.
-            xJoinSucursales.Where(New TField("D", "Cedi_Id"), pValue:=New TValue(pParam.Sucursal))
+            xJoinSucursales.Where(New TField("D", "Cedi_Id"), Valor2:=New TValue(pParam.Sucursal))
 
-            Dim xJoinSucursales1 As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:="Sucursal", pAlias:="B")
-            xJoinSucursales1.Where(New TField("D", "Emp_Id"), pValue:=New TField("B", "Emp_Id"))
-            xJoinSucursales1.Where(New TField("D", "Suc_Id"), pValue:=New TField("B", "Suc_Id"))
+            Dim xJoinSucursales1 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B")
+            xJoinSucursales1.Where(New TField("D", "Emp_Id"), Valor2:=New TField("B", "Emp_Id"))
+            xJoinSucursales1.Where(New TField("D", "Suc_Id"), Valor2:=New TField("B", "Suc_Id"))
 
-            Dim xJoinExistXBodega As New TJoin(pJoin:=TTipoJoin.LeftJoin, pDataSource:="Articulo_x_Compra", pAlias:="C")
-            xJoinExistXBodega.Where(New TField("B", "Emp_Id"), pValue:=New TField("C", "Emp_Id"))
-            xJoinExistXBodega.Where(New TField("B", "Suc_Id"), pValue:=New TField("C", "Suc_Id"))
+            Dim xJoinExistXBodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "C")
+            xJoinExistXBodega.Where(New TField("B", "Emp_Id"), Valor2:=New TField("C", "Emp_Id"))
+            xJoinExistXBodega.Where(New TField("B", "Suc_Id"), Valor2:=New TField("C", "Suc_Id"))
             ' Warehouse 0 is left out of the stock and transit figures.
-            xJoinExistXBodega.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Mayor, pValue:=New TValue(0))
-            xJoinExistXBodega.Where(New TField("A", "Articulo_Id"), pValue:=New TField("C", "Articulo_Id"))
+            xJoinExistXBodega.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Mayor, Valor2:=New TValue(0))
+            xJoinExistXBodega.Where(New TField("A", "Articulo_Id"), Valor2:=New TField("C", "Articulo_Id"))
 
             Dim xConsulta As New TQuery(_Transaccion.Conexion)
-            xConsulta.Selected(New TCast(pExpresion:=New TField("B", "Suc_Id"), pTypeField:=TypeField.EntBig, pAlias:="ID"))
+            xConsulta.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.EntBig, "ID"))
             xConsulta.Selected(New TField("B", "Suc_Nombre", "Nombre"))
             xConsulta.Selected(New TField("C", "Articulo_id", "Articulo"))
             ' Cantidad and Sugerido start at 0 so the list has the columns the allocation fills in
@@ -217,8 +217,8 @@ Partial Public Class TDistribucion
             xConsulta.Selected(New TValue(0, "Cantidad"))
             xConsulta.Selected(New TValue(0, "Sugerido"))
             ' A branch with no stock rows for the article shows 0 instead of NULL.
-            xConsulta.Selected(New TIsNull(pExpresion:=New TSum(pField:=New TField("C", "AxC_Existencia_Total")), pExpresion2:=New TValue(0), pAlias:="Existencia"))
-            xConsulta.Selected(New TMax(pField:=New TField("C", "AxC_Transito"), pAlias:="Transito"))
+            xConsulta.Selected(New TIsNull(New TSum(New TField("C", "AxC_Existencia_Total")), New TValue(0), "Existencia"))
+            xConsulta.Selected(New TMax(New TField("C", "AxC_Transito"), "Transito"))
             ' Indice restarts at 1 for each article. For example, two articles served to three
             ' branches each give 1, 2, 3, 1, 2, 3. Because the clause orders by the partition key
             ' itself, it does not fix which branch gets which number.
@@ -231,10 +231,10 @@ Partial Public Class TDistribucion
             xConsulta.From(xJoinExistXBodega)
 
             'relaciones entre fuentes de datos
-            xConsulta.Where(New TField("A", "Emp_Id"), pValue:=New TValue(pParam.Empresa))
-            xConsulta.Where(New TField("A", "Suc_Id"), pValue:=New TValue(pParam.Sucursal))
-            xConsulta.Where(New TField("A", "Bodega_Id"), pValue:=New TValue(pParam.Bodega))
-            xConsulta.Where(New TField("A", "Boleta_Id"), pValue:=New TValue(pParam.DocId))
+            xConsulta.Where(New TField("A", "Emp_Id"), Valor2:=New TValue(pParam.Empresa))
+            xConsulta.Where(New TField("A", "Suc_Id"), Valor2:=New TValue(pParam.Sucursal))
+            xConsulta.Where(New TField("A", "Bodega_Id"), Valor2:=New TValue(pParam.Bodega))
+            xConsulta.Where(New TField("A", "Boleta_Id"), Valor2:=New TValue(pParam.DocId))
 
             ' One row per branch and article. The slip lines for the same article are folded into
             ' a single sum.

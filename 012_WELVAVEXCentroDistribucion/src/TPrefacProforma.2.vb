@@ -93,7 +93,7 @@ Partial Public Class TPrefacProforma
             End If
 
             'Actualizar Proforma
-            If _Cols.Tipo = AccesoTablas.tipoFactura.Factura Then
+            If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                 If Not Actualizar_Proforma_Encabezado() Then
                     Throw New Exception(_MsgError)
                 End If
@@ -255,7 +255,7 @@ Partial Public Class TPrefacProforma
                 command.Table = "PV_" & _Cols.Tipo.ToString & "_Encabezado"
                 ' The key column depends on the type, but _Cols.Prefactura_Id holds the id for
                 ' both kinds of document.
-                If _Cols.Tipo = AccesoTablas.tipoFactura.Factura Then
+                If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                     command.Where(New AccesoDatos.TField("Prefactura_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Prefactura_Id))
                 Else
                     command.Where(New AccesoDatos.TField("Proforma_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Prefactura_Id))
@@ -265,7 +265,7 @@ Partial Public Class TPrefacProforma
                 If command.Execute Then
                     ' The quote is restored only after its pre-invoice header is really deleted.
                     ' It runs inside the same transaction, so a later rollback undoes both.
-                    If _Cols.Tipo = AccesoTablas.tipoFactura.Factura Then
+                    If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                         'Restaurar Proforma
                         Restaurar_Proforma_Encabezado()
                     End If
@@ -339,7 +339,7 @@ Partial Public Class TPrefacProforma
             command.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
             ' The id column is "<Tipo>_Id", matched against _Cols.Prefactura_Id for both types.
             command.Where(New AccesoDatos.TField("A", _Cols.Tipo.ToString & "_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Prefactura_Id))
-            If _Cols.Tipo = AccesoTablas.tipoFactura.Factura Then
+            If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                 command.Selected(New AccesoDatos.TField("A", "Proforma_Id"))
                 command.Selected(New AccesoDatos.TField("A", "Prefactura_Porc_Descuento", "PrefacProf_Porc_Descuento"))
                 command.Selected(New AccesoDatos.TField("A", "Prefactura_Estado", "PrefacProf_Estado"))
@@ -380,7 +380,7 @@ Partial Public Class TPrefacProforma
                     command.Data.TableName = "Encabezado"
                     _Data.Tables.Add(command.Data)
                     'cargo las columnas 
-                    If _Cols.Tipo = AccesoTablas.tipoFactura.Factura Then
+                    If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                         Record_Load()
                     End If
                     ' Child tables are added in this fixed order after "Encabezado".

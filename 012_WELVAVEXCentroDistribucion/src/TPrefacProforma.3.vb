@@ -16,7 +16,7 @@ Partial Public Class TPrefacProforma
 
             Filter.Selected(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Id"), _Cols.Tipo.ToString))
             Filter.Selected(New TField("A", "Cliente_Id", "Cliente"))
-            If _Cols.Tipo = tipoFactura.Factura Then
+            If _Cols.Tipo = tipoFactura.Prefactura Then
                 Filter.Selected(New TField("A", "Prefactura_Cliente", "Nombre"))
                 Filter.Selected(New TField("A", "Prefactura_Cliente_Ruta", "Ruta"))
             Else
@@ -25,7 +25,7 @@ Partial Public Class TPrefacProforma
             End If
             Filter.Selected(New TField("B", "Cliente_Direccion", "Direccion"))
             Filter.Selected(New TField("B", "Cliente_Telefono", "Telefono"))
-            If _Cols.Tipo = tipoFactura.Factura Then
+            If _Cols.Tipo = tipoFactura.Prefactura Then
                 ' The state column is added only for pre-invoices. The code "GU" is shown as
                 ' GUARDADO, and any other state as APLICADO.
                 Dim vEstado As New TCase(New TField("A", "Prefactura_Estado"), New TValue("APLICADO"), "Estado")

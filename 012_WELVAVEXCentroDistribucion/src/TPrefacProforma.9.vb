@@ -30,7 +30,7 @@ Partial Public Class TPrefacProforma
             vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             ' Invoices match the key on Prefactura_Id and other types on Proforma_Id; in both
             ' cases the key value comes from _Cols.Prefactura_Id.
-            If _Cols.Tipo = tipoFactura.factura Then
+            If _Cols.Tipo = tipoFactura.Prefactura Then
                 vQuery.Where(New TField("Prefactura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_Id))
             Else
                 vQuery.Where(New TField("Proforma_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_Id))
@@ -72,7 +72,7 @@ Partial Public Class TPrefacProforma
 
             vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            If _Cols.Tipo = tipoFactura.factura Then
+            If _Cols.Tipo = tipoFactura.Prefactura Then
                 vQuery.Where(New TField("Prefactura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_Id))
             Else
                 vQuery.Where(New TField("Proforma_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_Id))

@@ -726,11 +726,11 @@ Partial Public Class TCatalogo
 
     Public Function PrecioArticuloXProveedor_Insert(ByVal pConexion As String, pDatos As WELVAVEX.AccesoTablas.TRegPrecioArticuloXProveedor) As String
         Dim pMsgError As String = ""
-        Dim mTable As WELVAVEX.Catalogos.TPrecioArticuloXProveedor
+        Dim mTable As WELVAVEX.Precio.TPrecioArticuloXProveedor
 
         Try
             If ValidarConexion(pConexion) Then
-                mTable = New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                mTable = New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 ' The caller's record becomes Col as is; no field is overridden before Insert,
                 ' unlike AXP_Insert.
                 mTable.Col = pDatos
@@ -752,11 +752,11 @@ Partial Public Class TCatalogo
     End Function
     Public Function PrecioArticuloXProveedor_Update(ByVal pConexion As String, pDatos As WELVAVEX.AccesoTablas.TRegPrecioArticuloXProveedor) As String
         Dim pMsgError As String = ""
-        Dim mTable As WELVAVEX.Catalogos.TPrecioArticuloXProveedor
+        Dim mTable As WELVAVEX.Precio.TPrecioArticuloXProveedor
 
         Try
             If ValidarConexion(pConexion) Then
-                mTable = New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                mTable = New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 mTable.Col = pDatos
 
                 If Not mTable.Modify() Then
@@ -776,11 +776,11 @@ Partial Public Class TCatalogo
     End Function
     Public Function PrecioArticuloXProveedor_Delete(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String) As String
         Dim pMsgError As String = ""
-        Dim mTable As WELVAVEX.Catalogos.TPrecioArticuloXProveedor
+        Dim mTable As WELVAVEX.Precio.TPrecioArticuloXProveedor
 
         Try
             If ValidarConexion(pConexion) Then
-                mTable = New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                mTable = New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 mTable.Col.Emp_Id = pEmp_Id
                 ' Only company and item are set before Remove. No supplier id takes part in
                 ' this delete key, unlike AXP_Delete, which also sets Prov_Id.

@@ -19,7 +19,7 @@ Partial Public Class TCatalogo
         Dim MSGError As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim objeto As New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                Dim objeto As New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 objeto.Col.Emp_Id = pEmp_Id
                 objeto.Col.Articulo_Id = pArticulo_Id
                 objeto.Col.Prov_Id = pProv_Id
@@ -48,7 +48,7 @@ Partial Public Class TCatalogo
         Dim Reg As TRegPrecioArticuloXProveedor = Nothing
         Try
             If ValidarConexion(pConexion) Then
-                Dim objeto As New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                Dim objeto As New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 objeto.Col.Emp_Id = pEmp_Id
                 objeto.Col.Articulo_Id = pArticulo_Id
                 objeto.Col.Prov_Id = pProv_Id
@@ -73,7 +73,7 @@ Partial Public Class TCatalogo
         Dim Reg As List(Of TRegPrecioArticuloXProveedor) = Nothing
         Try
             If ValidarConexion(pConexion) Then
-                Dim objeto As New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                Dim objeto As New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 Reg = objeto.Lista(pParam)
             End If
         Catch ex As Exception
@@ -92,7 +92,7 @@ Partial Public Class TCatalogo
         Dim DS As DataSet = Nothing
         Try
             If ValidarConexion(pConexion) Then
-                Dim objeto As New WELVAVEX.Catalogos.TPrecioArticuloXProveedor(_Transaccion.Conexion)
+                Dim objeto As New WELVAVEX.Precio.TPrecioArticuloXProveedor(_Transaccion.Conexion)
                 If objeto.List(pParam) Then
                     DS = objeto.Data
                 Else

@@ -115,14 +115,14 @@ Partial Public Class TCatalogo
     ''' restriction.
     ''' </summary>
     Public Function ClienteTipoObservacion_Obtener_Restriccion(ByVal pConexion As String, ByVal pParam As ParamFilter) As TTipoRestriccionFacturaObservacion
-        ClienteTipoObservacion_Obtener_Restriccion = TTipoRestriccionFacturaObservacion.Ninguna
+        ClienteTipoObservacion_Obtener_Restriccion = TTipoRestriccionFacturaObservacion.Ninguno
         Try
             If ValidarConexion(pConexion) Then
                 Dim Crud As New WELVAVEX.Catalogos.TClienteTipoObservacion(_Transaccion.Conexion)
                 ClienteTipoObservacion_Obtener_Restriccion = Crud.Obtener_Restriccion(pParam)
             End If
         Catch x As Exception
-            ClienteTipoObservacion_Obtener_Restriccion = TTipoRestriccionFacturaObservacion.Ninguna
+            ClienteTipoObservacion_Obtener_Restriccion = TTipoRestriccionFacturaObservacion.Ninguno
         Finally
             _Transaccion.Conexion.Close()
         End Try

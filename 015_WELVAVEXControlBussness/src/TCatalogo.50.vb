@@ -440,7 +440,7 @@ Partial Public Class TCatalogo
                      pDescripcion_Full As String) As String
         Dim msg As String = ""
         Try
-            msg = Metodos.Save_Msg(Me._Transaccion.Conexion, pEmp_ID, pSuc_ID, pCaja_ID, pModulo_Id, pFecha, pCodigo, pDescripcion, pDescripcion_Full)
+            Metodos.Save_Msg(Me._Transaccion.Conexion, pEmp_ID, pSuc_ID, pCaja_ID, pModulo_Id, pFecha, pCodigo, pDescripcion, pDescripcion_Full)
         Catch ex As Exception
             msg = ex.Message
         Finally

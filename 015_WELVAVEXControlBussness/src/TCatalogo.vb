@@ -1,4 +1,4 @@
-Imports WELVAVEX.Accesostablas
+Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Accesodatos
 Imports WELVAVEX.Ventas
 Imports System.Data

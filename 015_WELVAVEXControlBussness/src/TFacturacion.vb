@@ -84,9 +84,9 @@ Public Class TFacturacion
         Try
             If (ValidarConexion(pConexion)) Then
                 Dim mFact As TFacturaLinea = New TFacturaLinea(_Transaccion.Conexion)
-                ' Data is only handed back when Determinar_Color_Alerta reports success. Otherwise
+                ' Data is only handed back when Determinar_Alertas reports success. Otherwise
                 ' its message is wrapped with GenereDSError.
-                If mFact.Determinar_Color_Alerta(pEmp_id, pSuc_id, pArt_id) Then
+                If mFact.Determinar_Alertas(pEmp_id, pSuc_id, pArt_id) Then
                     mDs = mFact.Data
                 Else
                     mDs = GenereDSError(mFact.MSG_Error)

@@ -500,7 +500,7 @@ Public Class TPreventas
             If ValidarConexion(pConexion) = True Then
                 Dim mTransaccion As TPreventa = New TPreventa(_Transaccion.Conexion, False)
 
-                If mTransaccion.Anular(pEmp_Id, pTipoDoc_id, Suc_Id, Preventa_Id, True) = False Then
+                If mTransaccion.Anular(pEmp_Id, pTipoDoc_id, Suc_Id, Preventa_Id) = False Then
                     Result = mTransaccion.MSG_Error
                 Else
                     Result = ""
@@ -528,7 +528,7 @@ Public Class TPreventas
             If ValidarConexion(pConexion) = True Then
                 Dim mTransaccion As TPreventa = New TPreventa(_Transaccion.Conexion, False)
 
-                If mTransaccion.Desbloquear(pEmp_Id, pTipoDoc_id, Suc_Id, Preventa_Id, True) = False Then
+                If mTransaccion.Desbloquear(pEmp_Id, pTipoDoc_id, Suc_Id, Preventa_Id) = False Then
                     Result = mTransaccion.MSG_Error
                 Else
                     Result = ""
@@ -562,7 +562,7 @@ Public Class TPreventas
                 ' Cambiar_Estado receives only the new state, so the key fields set on Col
                 ' above decide which pre-sale changes. Its return value is passed back to the
                 ' caller as it comes.
-                Result = mTransaccion.Cambiar_Estado(pEstado, True)
+                Result = mTransaccion.Cambiar_Estado(pEstado)
 
             Else
                 Result = "Conexión inválida!"

@@ -141,7 +141,7 @@ Public Class TSAP
         Dim Col As New List(Of TRegSAPCompraEncabezado)
         Try
             If ValidarConexion(pLlave) Then
-                Dim NTable As New TCompras(_Transaccion.Conexion)
+                Dim NTable As New SAP.TCompras(_Transaccion.Conexion)
                 Dim Param As New ParamFilter
                 Param.Empresa = pEmpresa
                 Param.Cadena = pCadena
@@ -162,7 +162,7 @@ Public Class TSAP
         Dim Col As New List(Of TRegSAPCompraEncabezado)
         Try
             If ValidarConexion(pLlave) Then
-                Dim NTable As New TCompras(_Transaccion.Conexion)
+                Dim NTable As New SAP.TCompras(_Transaccion.Conexion)
                 Dim Param As New ParamFilter
                 Param.Empresa = pEmpresa
                 Param.Cadena = pCadena
@@ -183,7 +183,7 @@ Public Class TSAP
         Dim Col As New List(Of TRegSAPCompraEncabezado)
         Try
             If ValidarConexion(pLlave) Then
-                Dim NTable As New TCompras(_Transaccion.Conexion)
+                Dim NTable As New SAP.TCompras(_Transaccion.Conexion)
                 Dim Param As New ParamFilter
                 Param.Empresa = pEmpresa
                 Param.Cadena = pCadena
@@ -204,7 +204,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim NTable As New TCompras(_Transaccion.Conexion)
+                Dim NTable As New SAP.TCompras(_Transaccion.Conexion)
                 NTable.Col = pDatos
                 If Not NTable.Actualizar_Referencia_SAP() Then
                     Res = NTable.MSG_Error
@@ -354,7 +354,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 ' An empty table skips all work and returns an empty string, the same result as
                 ' success.
                 If pDatos.Tables(0).Rows.Count > 0 Then
@@ -398,7 +398,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     If pDatos.Tables(0).Compute("Count(Emp_id)", "Activo = 2") > 0 Then
                         Catalogo.CuentaBancaria_Inactiva(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
@@ -436,7 +436,7 @@ Public Class TSAP
             F.Tables.Add(dTR)
 
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 ' pDatos must hold a second table, Tables(1), with the customer documents. Its
                 ' rows are matched to customers by Cliente_id.
                 If pDatos.Tables(0).Rows.Count > 0 Then
@@ -494,7 +494,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     If pDatos.Tables(0).Compute("Count(Emp_id)", "Activo = 2") > 0 Then
                         Catalogo.Catalogo_Inactiva(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
@@ -536,7 +536,7 @@ Public Class TSAP
             F.Tables.Add(dTR)
 
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     For Each Dr As DataRow In pDatos.Tables(0).Rows
                         If Not Catalogo.Tarjeta_Actualiza(Dr.Item("Emp_Id"), Dr.Item("ID"), Dr.Item("Nombre")) Then
@@ -565,7 +565,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     If pDatos.Tables(0).Compute("Count(Emp_id)", "Activo = 2") > 0 Then
                         Catalogo.Moneda_Inactiva(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
@@ -592,7 +592,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     ' Unlike the other catalogs, all entry types are inactivated whenever the
                     ' table has rows, without checking for Activo = 2. Every type still in use
@@ -630,7 +630,7 @@ Public Class TSAP
             F.Tables.Add(dTR)
 
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     If pDatos.Tables(0).Compute("Count(Emp_id)", "Activo = 2") > 0 Then
                         Catalogo.Proveedor_Inactiva(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
@@ -675,7 +675,7 @@ Public Class TSAP
             F.Tables.Add(dTR)
 
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     If pDatos.Tables(0).Compute("Count(Emp_id)", "Activo = 2") > 0 Then
                         Catalogo.Vendedor_Inactiva(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
@@ -705,7 +705,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     ' The Utiliza_CC flag is taken from the first row only. Every cost centre is
                     ' then inactivated before the loop, whatever the Activo values are, so only
@@ -740,7 +740,7 @@ Public Class TSAP
         Dim Res As String = ""
         Try
             If ValidarConexion(pLlave) Then
-                Dim Catalogo As New TCatalogo(_Transaccion.Conexion)
+                Dim Catalogo As New SAP.TCatalogo(_Transaccion.Conexion)
                 If pDatos.Tables(0).Rows.Count > 0 Then
                     For Each Dr As DataRow In pDatos.Tables(0).Rows
                         If Not Catalogo.MonedaCambio_Actualiza(Dr("Emp_id"), Dr("Cadena"), Dr("Moneda_id"), Dr("Fecha"), Dr("Monto")) Then

@@ -2170,5 +2170,26 @@ Public Class TApartado
 
 #End Region
 
+    ''' <summary>
+    ''' The item lines of the layaway keyed by _Cols (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id,
+    ''' Factura_Id), read as TFactura.List_Solo_Detail reads a document's lines, into _Data as
+    ''' table "Detalle".
+    ''' </summary>
+    Public Function Obtiene_Articulos() As Boolean
+        Dim oFactura As New TFactura(_Transaccion.Conexion, False)
+        oFactura.Col.Emp_Id = _Cols.Emp_Id
+        oFactura.Col.TipoDoc_id = _Cols.TipoDoc_id
+        oFactura.Col.Suc_Id = _Cols.Suc_Id
+        oFactura.Col.Caja_Id = _Cols.Caja_Id
+        oFactura.Col.Factura_Id = _Cols.Factura_Id
+        If oFactura.List_Solo_Detail() Then
+            _Eof = oFactura.Eof
+            Clear()
+            _Data.Tables.Add(oFactura.Data.Tables("Detalle").Copy())
+            Return True
+        End If
+        _MsgError = oFactura.MSG_Error
+        Return False
+    End Function
 
 End Class

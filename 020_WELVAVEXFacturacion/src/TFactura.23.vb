@@ -296,6 +296,33 @@ Partial Public Class TFactura
         End Try
     End Function
 
+    ''' <summary>
+    ''' Lots of the detail lines (filled by the CEDI dispatch, part 012). A missing table counts as
+    ''' success.
+    ''' </summary>
+    Protected Function Insertar_Detalle_Lote() As Boolean
+        Try
+            If _Data.Tables.Contains("Detalle_Lote") Then
+                Dim vInsert As New TInsert(_Transaccion.Conexion)
+                For Each vRow As DataRow In _Data.Tables("Detalle_Lote").Rows
+                    vInsert.Clear()
+                    vInsert.Table = "Ticket_Detalle_Lote"
+                    For Each vCol As DataColumn In _Data.Tables("Detalle_Lote").Columns
+                        vInsert.Into(vCol.ColumnName, New TValue(vRow(vCol)))
+                    Next
+                    If Not vInsert.Execute Then
+                        _MsgError = "Detalle_Lote " & vInsert.MSG_Error & " " & vInsert.SQL
+                        Return False
+                    End If
+                Next
+            End If
+            Return True
+        Catch ex As Exception
+            _MsgError = "Detalle_Lote " & ex.Message
+            Return False
+        End Try
+    End Function
+
 #End Region
 
 #Region " Bonificaciones "

@@ -201,5 +201,18 @@ Partial Public Class TFactura
     End Function
 #End Region
 
+    ''' <summary>
+    ''' Links invoices already written to their express orders: the "FacturaExpress" rows of
+    ''' _Data go through Insertar_Express (as when an invoice is written) in one transaction.
+    ''' </summary>
+    Public Function Insertar_Relacion_Factura_Express(ByVal pUsuario_Id As Integer) As Boolean
+        Me._Transaccion.BeginTransaction()
+        If Insertar_Express(pUsuario_Id) Then
+            Me._Transaccion.Commit()
+            Return True
+        End If
+        Me._Transaccion.RollBack()
+        Return False
+    End Function
 
 End Class

@@ -39,6 +39,8 @@ Partial Public Class TFactura
         _Servicios = New DataTable
         _Bonificaciones = New DataTable
         _Observaciones = New DataTable
+        _Servicio_Impuesto = New DataTable
+        _Detalle_Lote = New DataTable
 
 
         ' Names are set before the tables go into _Data, otherwise the collection generates
@@ -57,6 +59,8 @@ Partial Public Class TFactura
         _Servicios.TableName = "Servicios"
         _Bonificaciones.TableName = "Bonificaciones"
         _Observaciones.TableName = "Observaciones"
+        _Servicio_Impuesto.TableName = "Servicio_Impuesto"
+        _Detalle_Lote.TableName = "Detalle_Lote"
 
         'Agregado 01/02/2007
         _Data.Tables.Add(_Encabezado)
@@ -75,6 +79,8 @@ Partial Public Class TFactura
         _Data.Tables.Add(_Servicios)
         _Data.Tables.Add(_Bonificaciones)
         _Data.Tables.Add(_Observaciones)
+        _Data.Tables.Add(_Servicio_Impuesto)
+        _Data.Tables.Add(_Detalle_Lote)
 
         '------------ ESTRUCTURA DE TABLA PARA EL DETALLE DE LA FACTURA ------------
         '2016.08.15 TK: 16016 Descuento Financiero.
@@ -390,6 +396,7 @@ Partial Public Class TFactura
         _Servicios.Columns.Add(New DataColumn("Monto", System.Type.GetType("System.Double")))
         _Servicios.Columns.Add(New DataColumn("Impuesto", System.Type.GetType("System.Double")))
         _Servicios.Columns.Add(New DataColumn("Total", System.Type.GetType("System.Double")))
+        _Servicios.Columns.Add(New DataColumn("Impuesto_Monto_Devuelto", System.Type.GetType("System.Double")))
         '-----------------------------------------------------------------------------
 
         '------------ ESTRUCTURA DE TABLA PARA LAS BONIFICACIONES DE LA FACTURA ------------
@@ -429,6 +436,41 @@ Partial Public Class TFactura
             .Columns.Add(New DataColumn("FacObs_Valor", System.Type.GetType("System.String")))
             .Columns.Add(New DataColumn("FacObs_Fec_Actualizacion", System.Type.GetType("System.DateTime")))
 
+        End With
+
+        '------------ ESTRUCTURA DE TABLA PARA LOS IMPUESTOS DE LOS SERVICIOS ------------
+        With _Servicio_Impuesto
+            .Columns.Add(New DataColumn("Emp_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("TipoDoc_id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Suc_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Caja_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Factura_Id", System.Type.GetType("System.Int64")))
+            .Columns.Add(New DataColumn("Servicio_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Impuesto_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Impuesto_Porc", System.Type.GetType("System.Double")))
+            .Columns.Add(New DataColumn("Impuesto_Porc_Original", System.Type.GetType("System.Double")))
+            .Columns.Add(New DataColumn("Impuesto_Porc_Exoneracion", System.Type.GetType("System.Double")))
+            .Columns.Add(New DataColumn("Impuesto_Monto", System.Type.GetType("System.Double")))
+            .Columns.Add(New DataColumn("Impuesto_Monto_Devuelto", System.Type.GetType("System.Double")))
+        End With
+
+        '------------ ESTRUCTURA DE TABLA PARA LOS LOTES DEL DETALLE ------------
+        With _Detalle_Lote
+            .Columns.Add(New DataColumn("Emp_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("TipoDoc_id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Suc_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Caja_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Factura_Id", System.Type.GetType("System.Int64")))
+            .Columns.Add(New DataColumn("Detalle_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Articulo_Id", System.Type.GetType("System.String")))
+            .Columns.Add(New DataColumn("Lote_Numero", System.Type.GetType("System.String")))
+            .Columns.Add(New DataColumn("Lote_Cantidad", System.Type.GetType("System.Double")))
+            .Columns.Add(New DataColumn("Lote_Vence", System.Type.GetType("System.Boolean")))
+            .Columns.Add(New DataColumn("Lote_Fecha_Vencimiento", System.Type.GetType("System.DateTime")))
+            .Columns.Add(New DataColumn("Usuario_Id", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Usuario_Id_Autoriza", System.Type.GetType("System.Int32")))
+            .Columns.Add(New DataColumn("Fecha_Despacho_Vale", System.Type.GetType("System.DateTime")))
+            .Columns.Add(New DataColumn("Fecha_Actualizacion", System.Type.GetType("System.DateTime")))
         End With
 
     End Sub

@@ -262,5 +262,45 @@ Partial Public Class TFactura
         End Try
     End Function
 
+    ''' <summary>
+    ''' Lists every return or credit note recorded against the invoice keyed by _Cols.Emp_Id, Suc_Id,
+    ''' TipoDoc_id, Caja_Id and Factura_Id, whether or not it is still in the ticket queue. As with
+    ''' List_FacturaTieneDevolucion, an empty result is a success with _Eof True.
+    ''' </summary>
+    Public Function List_FacturaTieneDevolucionNotaReconocimiento() As Boolean
+        Try
+            Dim _Query_Detail As New TQuery(_Transaccion.Conexion)
+            With _Query_Detail
+                .Selected(New TField("B", "Emp_Id"))
+                .Selected(New TField("B", "TipoDoc_id"))
+                .Selected(New TField("B", "Suc_id"))
+                .Selected(New TField("B", "Caja_id"))
+                .Selected(New TField("B", "Devolucion_Id"))
+                .Selected(New TField("B", "Devolucion_Fecha"))
+                .Selected(New TField("B", "Devolucion_Total"))
+                .From(New TFrom("Factura_Devolucion", "B", True))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("B", "Suc_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                .Where(New TField("B", "Caja_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .Where(New TField("B", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+            End With
+            If _Query_Detail.Open Then
+                _Eof = _Query_Detail.RowCount <= 0
+                Me.Clear()
+                _Data.Tables.Add(_Query_Detail.Data)
+                _MsgError = ""
+                Return True
+            Else
+                Save_Msg(Me, _Query_Detail.MSG_Error, "List_FacturaTieneDevolucionNotaReconocimiento")
+                _MsgError = _Query_Detail.MSG_Error
+                Return False
+            End If
+        Catch ex As Exception
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
+        End Try
+    End Function
 
 End Class

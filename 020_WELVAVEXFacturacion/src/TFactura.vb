@@ -38,6 +38,10 @@ Partial Public Class TFactura
     Private _FactDespCedi As DataTable
     Private _Bonificaciones As DataTable
     Private _Observaciones As DataTable
+    Private _Servicio_Impuesto As DataTable
+    Private _Detalle_Lote As DataTable
+    ' Origin a contingency invoice is queued under: "PV", or "CE" while Insert_FACTCEDI saves.
+    Private _Origen_Cola_FE As String = "PV"
     Private _ListaPrecios As Long
     Private _AplicaComprometidoExpress As Boolean = False
     Private _AplicaComprometidoCEDI As Boolean
@@ -97,6 +101,18 @@ Partial Public Class TFactura
     Public ReadOnly Property Detalle() As DataTable
         Get
             Return _Detalle
+        End Get
+    End Property
+
+    Public ReadOnly Property Servicio_Impuesto() As DataTable
+        Get
+            Return _Servicio_Impuesto
+        End Get
+    End Property
+
+    Public ReadOnly Property Detalle_Lote() As DataTable
+        Get
+            Return _Detalle_Lote
         End Get
     End Property
 
@@ -278,6 +294,7 @@ Partial Public Class TFactura
             If Not Insertar_Encuesta() Then Throw New Exception(_MsgError)
             If Not Insertar_Detalle_Bonificacion() Then Throw New Exception(_MsgError)
             If Not Insertar_Detalle_Serie() Then Throw New Exception(_MsgError)
+            If Not Insertar_Detalle_Lote() Then Throw New Exception(_MsgError)
             If Not Insertar_Observaciones() Then Throw New Exception(_MsgError)
 
             'Insertar cupones patrocinadores
@@ -342,9 +359,9 @@ Partial Public Class TFactura
             End If
 
             ' A positive contingency number queues the document for later e-invoice sending,
-            ' with origin "PV".
+            ' with origin "PV" ("CE" when Insert_FACTCEDI saves it).
             If _Row("Factura_Num_Contingencia") > 0 Then
-                If Not Insertar_Cola_FE("PV") Then Throw New Exception(_MsgError)
+                If Not Insertar_Cola_FE(_Origen_Cola_FE) Then Throw New Exception(_MsgError)
             End If
 
             ' Commit runs only after every insert and queue step has succeeded.
@@ -365,6 +382,19 @@ Partial Public Class TFactura
 
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' Saves, as Insert does, an invoice the CEDI dispatch (part 012, TDespacho) built; a
+    ''' contingency invoice is queued with origin "CE".
+    ''' </summary>
+    Public Function Insert_FACTCEDI() As Boolean
+        _Origen_Cola_FE = "CE"
+        Try
+            Return Insert()
+        Finally
+            _Origen_Cola_FE = "PV"
+        End Try
     End Function
 
     ''' <summary>

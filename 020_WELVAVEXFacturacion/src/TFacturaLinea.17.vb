@@ -84,7 +84,7 @@ Partial Public Class TFacturaLinea
                                                 ByVal pCliente_Id As Integer, _
                                                 ByVal pForma_Pago_Descuento As Integer, _
                                                 ByVal pForma_Pago_Tarjeta_Id As Integer, _
-                                                ByVal pMarca_Comercial_Id As Int64) As TRegFacturaDescuento
+                                                Optional ByVal pMarca_Comercial_Id As Int64 = 0) As TRegFacturaDescuento
         Dim regFacturaDescuento As TRegFacturaDescuento
         Dim oArts As Catalogos.TArticulo
         Dim oArtsSuc As Catalogos.TArticuloXSucursal

@@ -121,8 +121,8 @@ Partial Public Class TFacturaLinea
 #End Region
 
   Public Function Determina_Promocion(ByVal pEmp_id As Integer, ByVal pSuc_id As Integer,
-                              ByVal pArt_id As String, ByVal pCantidad As Integer, ByVal pCliente_id As Integer,
-                              ByVal pCliente_Tipo As Integer) As TRegFacturaPromocion
+                              ByVal pArt_id As String, ByVal pCantidad As Integer, Optional ByVal pCliente_id As Integer = 0,
+                              Optional ByVal pCliente_Tipo As Integer = 0) As TRegFacturaPromocion
     Try
       Dim vArticulo As New TArticulo(_Transaccion.Conexion)
 

@@ -601,4 +601,20 @@ Partial Public Class TFacturaLinea
 
 #End Region
 
+    ''' <summary>
+    ''' The scan of an ordinary sale (ListScaneo) for a client who shows a loyalty card: a points
+    ''' card (TTipo_Tarjeta.PUNTOS) with a numeric number prices the frequent-customer points;
+    ''' any card number goes on as the wallet card. pConexion, pUrl_Lealtad and pFacturaTipo are
+    ''' the caller's context and change nothing here.
+    ''' </summary>
+    Public Function Articulo_Scaneo(pConexion As String, pEmp_id As Integer, pSuc_id As Integer, pBod_id As Integer, pUrl_Lealtad As String,
+                                    pArt_id As String, pCliente_id As Integer, pCantidad As Double, pForma_Pago_Descuento As Integer,
+                                    pForma_Pago_Tarjeta_Id As Integer, pTipo_Tarjeta_Lealtad As Integer, pTarjeta_Lealtad As String,
+                                    pFactura_Clase As Integer, pFactura_Clase_Llave As Long, pFacturaTipo As Integer) As Boolean
+        Dim mTarjeta_Id As Integer = 0
+        If pTipo_Tarjeta_Lealtad = TTipo_Tarjeta.PUNTOS AndAlso IsNumeric(pTarjeta_Lealtad) Then mTarjeta_Id = CInt(pTarjeta_Lealtad)
+        Return ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, pForma_Pago_Descuento, pForma_Pago_Tarjeta_Id, 0,
+                          mTarjeta_Id, pTarjeta_Lealtad, pFactura_Clase, pFactura_Clase_Llave)
+    End Function
+
 End Class

@@ -85,7 +85,7 @@ Partial Public Class TPreventa
     ''' The key is read from the first row of the already loaded "Encabezado" table. If that table
     ''' or row is missing, the exception is caught and the function returns False.
     ''' </summary>
-    Public Function Exists(ByRef pEstado As String) As Boolean
+    Public Function Exists(Optional ByRef pEstado As String = "") As Boolean
         Try
             Dim Datar As DataRow
             ' Not found and query failure both return False. Only the failure path sets _MsgError,

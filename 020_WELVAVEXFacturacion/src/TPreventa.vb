@@ -611,4 +611,78 @@ Partial Public Class TPreventa
         End Try
     End Function
 
+    ''' <summary>
+    ''' The pre-sale monitor (part 015 TPreventas): reads PV_Preventa_Encabezado rows of the branch
+    ''' in _Cols (Emp_Id, Suc_Id) into _Data as table "Encabezado". pSoloPendientes keeps those
+    ''' neither invoiced (2) nor cancelled (3), oldest first; pPreventa_Id above 0 selects that
+    ''' pre-sale (False with "No hay datos" when it is not there); pPorTipoDoc adds _Cols.TipoDoc_id.
+    ''' </summary>
+    Private Function Listar_Monitor(pSoloPendientes As Boolean, pPreventa_Id As Long, pPorTipoDoc As Boolean) As Boolean
+        Try
+            Dim q As New TQuery(Me._Transaccion.Conexion)
+            q.Selected(New TField("A", "Emp_Id"))
+            q.Selected(New TField("A", "TipoDoc_Id"))
+            q.Selected(New TField("A", "Suc_Id"))
+            q.Selected(New TField("A", "Preventa_Id"))
+            q.Selected(New TField("A", "Estado"))
+            q.Selected(New TField("A", "Cliente_Id"))
+            q.Selected(New TField("A", "Preventa_Cliente"))
+            q.Selected(New TField("A", "Vendedor_Id"))
+            q.Selected(New TField("A", "Usuario_Id"))
+            q.Selected(New TField("A", "Preventa_Fecha"))
+            q.Selected(New TField("A", "Preventa_Articulos"))
+            q.Selected(New TField("A", "Preventa_Total"))
+            q.From(New TFrom("PV_Preventa_Encabezado", "A", True))
+            q.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(Me._Cols.Emp_Id))
+            q.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
+            If pPorTipoDoc Then q.Where(New TField("A", "TipoDoc_Id"), TOperador.Igual, New TValue(Me._Cols.TipoDoc_id))
+            If pPreventa_Id > 0 Then q.Where(New TField("A", "Preventa_Id"), TOperador.Igual, New TValue(pPreventa_Id))
+            If pSoloPendientes Then q.Where(New TField("A", "Estado"), TOperador.In, New TConjunto("0,1"))
+            q.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Ascendente)
+            If q.Open Then
+                Me._Eof = q.RowCount <= 0
+                Me.Clear()
+                q.Data.TableName = "Encabezado"
+                Me._Data.Tables.Add(q.Data)
+                If Me._Eof And pPreventa_Id > 0 Then
+                    Me._MsgError = "No hay datos"
+                    Return False
+                End If
+                Return True
+            Else
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, q.MSG_Error, "Listar_Monitor")
+                Me._MsgError = q.MSG_Error
+                Return False
+            End If
+        Catch ex As Exception
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            Me._MsgError = ex.Message
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>The pending pre-sales of the branch in _Cols.</summary>
+    Public Function List_Monitor() As Boolean
+        Return Listar_Monitor(True, 0, False)
+    End Function
+
+    ''' <summary>The header of the pre-sale keyed by _Cols (Emp_Id, Suc_Id, Preventa_Id), in any state.</summary>
+    Public Function ListKey_Monitor() As Boolean
+        Return Listar_Monitor(False, Me._Cols.Preventa_Id, False)
+    End Function
+
+    ''' <summary>The pre-sale keyed by _Cols (with TipoDoc_id) while it is still pending on the monitor.</summary>
+    Public Function ListKey_Monitor_Preventa() As Boolean
+        Return Listar_Monitor(True, Me._Cols.Preventa_Id, True)
+    End Function
+
+    ''' <summary>The header of the pre-sale whose number (_Cols.Numero) the branch gave out.</summary>
+    Public Function ListKey_Numero_Sucursal() As Boolean
+        If Not IsNumeric(Me._Cols.Numero) Then
+            Me._MsgError = "No hay datos"
+            Return False
+        End If
+        Return Listar_Monitor(False, CLng(Me._Cols.Numero), False)
+    End Function
+
 End Class

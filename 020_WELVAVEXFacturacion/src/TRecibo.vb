@@ -639,4 +639,47 @@ Public Class TRecibo
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Lists the receipts (payments) made on the document keyed by _Cols.Emp_Id, Suc_Id, Caja_Id
+    ''' and Factura_Id, oldest first, into _Data. No receipt gives False with "No hay datos".
+    ''' </summary>
+    Public Function Lista_Recibo() As Boolean
+        Try
+            Dim __Query As New TQuery(_Transaccion.Conexion)
+            __Query.Selected(New TField("A", "Emp_Id"))
+            __Query.Selected(New TField("A", "Suc_Id"))
+            __Query.Selected(New TField("A", "Caja_Id"))
+            __Query.Selected(New TField("A", "Recibo_Id"))
+            __Query.Selected(New TField("A", "Recibo_Fecha"))
+            __Query.Selected(New TField("A", "Recibo_Total"))
+            __Query.Selected(New TField("A", "Saldo_Anterior"))
+            __Query.Selected(New TField("A", "Usuario_id"))
+            __Query.From(New TFrom("Recibo", "A", True))
+            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            __Query.Where(New TField("A", "Suc_Documento"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
+            __Query.Where(New TField("A", "Caja_Documento"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
+            __Query.Where(New TField("A", "Documento_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            __Query.OrdenBy(New TField("A", "Recibo_Fecha"), TipoOrden.Ascendente)
+            If __Query.Open Then
+                _Eof = __Query.RowCount <= 0
+                Clear()
+                _Data.Tables.Add(__Query.Data)
+                If _Eof Then
+                    _MsgError = "No hay datos"
+                    Return False
+                End If
+                Return True
+            Else
+                Save_Msg(Me, __Query.MSG_Error, "Lista_Recibo")
+                _MsgError = __Query.MSG_Error
+                Return False
+            End If
+        Catch ex As Exception
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
+        End Try
+    End Function
+
 End Class

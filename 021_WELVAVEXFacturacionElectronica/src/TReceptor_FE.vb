@@ -541,4 +541,34 @@ Public Class TReceptor_FE
         End If
     End Function
 
+    ''' <summary>
+    ''' Tells whether a receptor with Col.NumIdentificacion_Con_Formato is already stored. When it
+    ''' is, Col.Id takes that row's Id and the rest of Col stays as the caller set it, so Update
+    ''' then rewrites that row with the caller's data.
+    ''' </summary>
+    Public Function ListKey_Con_Formato_Existe() As Boolean
+        Try
+            Dim _Select As New TQuery(_Conexion)
+            _Select.Selected(New TField("A", "Id"))
+            _Select.From(New TFrom("Receptor", "A", True))
+            _Select.Where(New TField("A", "NumIdentificacion_Con_Formato"), OperadoresFiltros.Igual,
+                          New TValue(_Cols.NumIdentificacion_Con_Formato))
+            If _Select.Open Then
+                If _Select.RowCount > 0 Then
+                    _Cols.Id = CLng(_Select.Data.Rows(0).Item("Id"))
+                    Return True
+                End If
+                Return False
+            Else
+                Save_Msg(Me, _Select.MSG_Error, "ListKey_Con_Formato_Existe")
+                _MsgError = _Select.MSG_Error
+                Return False
+            End If
+        Catch Ex As Exception
+            Save_Msg(Me, Ex.Message, "ListKey_Con_Formato_Existe")
+            _MsgError = Ex.Message
+            Return False
+        End Try
+    End Function
+
 End Class

@@ -1,0 +1,193 @@
+Imports System.IO
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports Xunit
+Imports ServiciosWCF
+
+''' <summary>
+''' The service reads the Maestro system's connection from the registry, as the site does: the
+''' fixture writes HKLM\Software\CyvoDor\Config\Maestro in a Mono registry folder of its own.
+''' </summary>
+Public Class RegistroMaestro
+    ' The SQL Server stand-in that stubs/SqlServer/start.sh starts (SQLSTANDIN_CONNECTION overrides it).
+    Public Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
+        "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
+
+    Public Sub New()
+        Dim carpeta = Path.Combine(Path.GetTempPath(), "serviciowcf-tests-" & Process.GetCurrentProcess().Id)
+        Dim llave = Path.Combine(carpeta, "LocalMachine", "software", "cyvodor", "config", "maestro")
+        Directory.CreateDirectory(llave)
+        File.WriteAllText(Path.Combine(llave, "values.xml"),
+            "<values><value name=""Conexion"" type=""string"">" & Security.SecurityElement.Escape(Cadena) &
+            "</value><value name=""Tipo"" type=""string"">MSSQL</value></values>")
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", carpeta)
+    End Sub
+End Class
+
+Public Class SeguridadTests
+    Implements IClassFixture(Of RegistroMaestro)
+
+    Private Function Token() As String
+        Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+    End Function
+
+    <Fact>
+    Public Sub Login_DaUnaLlave_YRechazaLaClaveErrada()
+        Dim usuario = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0)
+        Assert.Equal(1, usuario.Usuario_Id)
+        Assert.False(String.IsNullOrEmpty(usuario.Llave))
+        Assert.Equal("", usuario.Mensaje)
+        ' A wrong password is refused through Mensaje (the login's own rule: Ingreso = Mensaje = "").
+        Dim errado = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "otra", 0)
+        Assert.NotEqual("", errado.Mensaje)
+    End Sub
+
+    <Fact>
+    Public Sub LaLlaveAbreLasLlamadas_YUnaLlaveErradaNo()
+        Assert.Equal("admin", New WCFSeguridad().Seg_Usuario_ListKey(Token(), 1).Login)
+        Assert.Equal("Conexion invalid!", New WCFSeguridad().Seg_Rol_Delete("no-es-una-llave", 1))
+    End Sub
+
+    <Fact>
+    Public Sub SinLicencia_LaSucursalSeRechaza()
+        Assert.Equal("No existe la licencia asociada a la sucursal", New WCFSeguridad().Seg_Verificar_Licencia(1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub SinLicencia_ElPuestoSeRechaza()
+        Dim usuario = New WCFSeguridad().Seg_Usuario_Login_Licencia(1, "admin", "Welvavex1", 0, 1, 1, "00-11-22-33-44-55")
+        Assert.True(usuario Is Nothing OrElse String.IsNullOrEmpty(usuario.Llave))
+    End Sub
+    <Fact>
+    Public Sub UsuariosYRoles_IdaYVuelta()
+        Dim llave = Token()
+        Dim rol As New TRegSegRol With {.Nombre = "Rol 5000", .Padre = 1, .Nivel = 2}
+        Dim respRol = New WCFSeguridad().Seg_Rol_Insert(llave, rol)
+        Assert.StartsWith("ID:", respRol)
+        Dim rolId = CInt(respRol.Substring(3))
+        rol.Rol_Id = rolId
+        rol.Nombre = "Rol 5000 b"
+        Assert.Equal("", New WCFSeguridad().Seg_Rol_Update(llave, rol))
+        Assert.Equal("Rol 5000 b", New WCFSeguridad().Seg_Rol_ListKey(llave, rolId).Nombre)
+
+        Dim usuario As New TRegSegUsuario
+        usuario.Initialize()
+        usuario.Rol_Id = rolId
+        usuario.Nombre = "Usuario 5000"
+        usuario.Login = "u5000-" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        usuario.Password = "Clave5000"
+        usuario.Fecha_Exp_Pw = Now.AddYears(1)
+        usuario.Horario = 1
+        Dim respUsuario = New WCFSeguridad().Seg_Usuario_Insert(llave, 1, usuario)
+        Assert.StartsWith("ID:", respUsuario)
+        ' The same login a second time (a new user: no id) is refused.
+        usuario.Usuario_Id = 0
+        Assert.Equal("El login ya existe, indique un nuevo login", New WCFSeguridad().Seg_Usuario_Insert(llave, 1, usuario))
+    End Sub
+
+    <Fact>
+    Public Sub MenusYOpciones_IdaYVuelta()
+        Dim llave = Token()
+        Call New WCFSeguridad().Seg_Menu_Opciones_Delete(llave, 1, 5000, 1)
+        Call New WCFSeguridad().Seg_Menu_Delete(llave, 1, 5000)
+        Dim menu As New TRegSegMenu With {.Modulo_Id = 1, .Menu_Id = 5000, .Nombre = "Menu 5000", .Nombre_Corto = "M5000", .Url = "", .Url_Busqueda = "", .Imagen = "", .Url_Detalle = ""}
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert(llave, menu))
+        Dim opcion As New TRegSegMenuOpciones With {.Modulo_Id = 1, .Menu_Id = 5000, .Opcion_Id = 1, .Nombre = "Opcion 5000", .Url = "", .Imagen = ""}
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Opciones_Insert(llave, opcion))
+        ' A menu is read together with its option 1.
+        Assert.Equal("Menu 5000", New WCFSeguridad().Seg_Menu_ListKey(llave, 1, 5000).Nombre)
+        Assert.Equal("Opcion 5000", New WCFSeguridad().Seg_Menu_Opciones_ListKey(llave, 1, 5000, 1).Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub Horarios_IdaYVuelta()
+        Dim llave = Token()
+        Dim horario As New TRegSegHorario With {.Nombre = "Horario 5000", .Fecha_Inicio = Today, .Fecha_Final = Today.AddYears(1)}
+        Dim resp = New WCFSeguridad().Seg_Horario_Insert(llave, horario)
+        Assert.StartsWith("ID:", resp)
+        Assert.Equal("Horario 5000", New WCFSeguridad().Seg_Horario_ListKey(llave, CInt(resp.Substring(3))).Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub ParametrosSeguridad_IdaYVuelta()
+        Dim llave = Token()
+        Dim parametros = New WCFSeguridad().Parametros_Seguridad_ListKey(llave)
+        Dim antes = parametros.Max_Dia_Autentica_DobleFactor
+        parametros.Max_Dia_Autentica_DobleFactor = antes + 1
+        Assert.Equal("", New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros))
+        Assert.Equal(antes + 1, New WCFSeguridad().Parametros_Seguridad_ListKey(llave).Max_Dia_Autentica_DobleFactor)
+        parametros.Max_Dia_Autentica_DobleFactor = antes
+        Assert.Equal("", New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros))
+    End Sub
+
+    <Fact>
+    Public Sub SucursalOffLine_IdaYVuelta()
+        Dim llave = Token()
+        ' Insert numbers the branch itself: the next Suc_id of the company, 1 for company 5000.
+        Call New WCFSeguridad().Sucursal_OffLine_Delete(llave, 5000, 1)
+        Dim sucursal As New TRegSucursalOffLine With {.Emp_id = 5000, .Usuario_id = 1, .Fecha = Today}
+        Assert.Equal("", New WCFSeguridad().Sucursal_OffLine_Insert(llave, sucursal))
+        Assert.True(New WCFSeguridad().ConsultaSucursalOffline(llave, 5000, 1))
+        Assert.Equal(1, New WCFSeguridad().Sucursal_OffLine_ListKey(llave, 5000, 1).Usuario_id)
+        Assert.Equal("", New WCFSeguridad().Sucursal_OffLine_Delete(llave, 5000, 1))
+        Assert.False(New WCFSeguridad().ConsultaSucursalOffline(llave, 5000, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ModuloDemoVencido_SeRechaza()
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim del As New TDelete(t.Conexion)
+        del.Table = "Seg_Modulo"
+        del.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(5000))
+        del.Execute()
+        Dim ins As New TInsert(t.Conexion)
+        ins.Table = "Seg_Modulo"
+        ins.Into("Modulo_Id", New TValue(5000))
+        ins.Into("Modulo_Nombre", New TValue("Demo 5000"))
+        For Each campo In {"Modulo_Major", "Modulo_Minor", "Modulo_Release", "Modulo_Build", "Modulo_Versiones_Atras"}
+            ins.Into(campo, New TValue(0))
+        Next
+        ins.Into("Modulo_AssemblyName", New TValue("Demo5000"))
+        ins.Into("Modulo_Demo", New TValue(1))
+        ins.Into("Modulo_Fecha_Demo", New TValue(Today.AddDays(-1)))
+        Assert.True(ins.Execute(), ins.MSG_Error)
+        t.Conexion.Close()
+        Assert.Equal(VersionEstado.ModuloDemoExpirado, New WCFSeguridad().Seg_Control_Version(5000, "PC5000", New DataSet).Operacion)
+        Assert.NotEqual(VersionEstado.ModuloDemoExpirado, New WCFSeguridad().Seg_Control_Version(1, "PC5000", New DataSet).Operacion)
+    End Sub
+    <Fact>
+    Public Sub CodigoDobleFactor_ApruebaUnaVez()
+        ' The code's owner (admin) holds option 1 of menu 5001, not option 2.
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim del As New TDelete(t.Conexion)
+        del.Table = "Seg_Menu_Opciones_x_Usuario"
+        del.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(5001))
+        del.Execute()
+        Dim ins As New TInsert(t.Conexion)
+        ins.Table = "Seg_Menu_Opciones_x_Usuario"
+        ins.Into("Modulo_Id", New TValue(1))
+        ins.Into("Menu_Id", New TValue(5001))
+        ins.Into("Opcion_Id", New TValue(1))
+        ins.Into("Usuario_Id", New TValue(1))
+        Assert.True(ins.Execute(), ins.MSG_Error)
+        t.Conexion.Close()
+
+        Dim codigo = New WELVAVEX.ControlBussness.TSeguridad().LDCODE_Genera_Codigo_Doble_Factor("admin")
+        Assert.Equal(1S, codigo.Respuesta_Id)
+        Assert.Equal(0S, New WCFSeguridad().LDCODE_Validar_Codigo_Doble_Factor(codigo.DF_Id, 1, 1, 5000, 1, 5001, 2, 1, "D5000").Respuesta_Id)
+        Dim aprobado = New WCFSeguridad().LDCODE_Validar_Codigo_Doble_Factor(codigo.DF_Id, 1, 1, 5000, 1, 5001, 1, 1, "D5000")
+        Assert.Equal(1S, aprobado.Respuesta_Id)
+        Assert.Equal(1, aprobado.Usuario_Id_Aprueba)
+        ' Used once: the switch of cashier 5000 accepts it, a second approval does not.
+        Assert.Equal("", New WCFSeguridad().LDCODE_Validar_Codigo_Switch_Autonomo_Tradicional(Token(), 1, 1, 5000, CInt(codigo.DF_Id)))
+        Assert.Equal(0S, New WCFSeguridad().LDCODE_Validar_Codigo_Doble_Factor(codigo.DF_Id, 1, 1, 5000, 1, 5001, 1, 1, "D5000").Respuesta_Id)
+    End Sub
+
+    <Fact>
+    Public Sub LlaveCifrada_IngresaSinClave()
+        ' The app carries the session token encrypted; the façade signs its owner in with it.
+        Dim cifrada = New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Encriptar_Llave(Token())
+        Assert.Equal("admin", New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Login_App(1, cifrada).Login)
+        Assert.Null(New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Login_App(1, "no-es-una-llave"))
+    End Sub
+End Class

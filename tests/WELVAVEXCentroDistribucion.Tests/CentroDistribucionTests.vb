@@ -1,0 +1,163 @@
+Imports System.Data.SqlClient
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.CentroDistribucion
+Imports Xunit
+
+''' <summary>Connection to the SQL Server stand-in and the rows the tests prepare (companies 12000-12999).</summary>
+Public Module Base
+    Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
+        "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
+    Private ReadOnly _Azar As New Random()
+
+    Public Function Conexion() As Acceso_Generico
+        Return New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion
+    End Function
+
+    Public Function Empresa_Nueva() As Integer
+        SyncLock _Azar
+            Return 12000 + _Azar.Next(1, 999)
+        End SyncLock
+    End Function
+
+    Public Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>A dispatch (CEDI 1, branch 2, order 30, sub-order 1) of one article line, in the given states.</summary>
+    Public Sub Despacho(pEmpresa As Integer, pEstado As String, pEstadoDespacho As String, pPreparador As Integer)
+        Escalar("INSERT INTO Inv_Despacho_Encabezado (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Bodega_CEDI, Guia_id, Cliente_Id, Desp_Tipo, " &
+                "Desp_Subtotal, Desp_Descuento, Desp_Impuesto, Desp_Total, Desp_Precio_Total, Desp_Comentario, Desp_Estado, Desp_Original_Lineas, " &
+                "Desp_Original_Cantidad, Desp_Despachado_Lineas, Desp_Despachado_Cantidad, Desp_Fecha_Prepara, Desp_Usuario_Prepara, Desp_Fecha_Auditoria, " &
+                "Desp_Usuario_Auditoria, Desp_Fecha_Aplicado, Desp_Usuario_Aplica, Desp_Fecha_Transporte, Desp_Fecha_Recibido, Desp_Fecha_Anulado, " &
+                "Desp_Usuario_Anula, Desp_Fecha_Activado, Desp_Usuario_Activa, Desp_Impreso, Desp_Impreso_Fecha, Desp_Usuario_Despacha, " &
+                "Desp_Estado_Despacho, Desp_Usuario_Conteo) VALUES (@p0, 1, 2, 30, 1, 1, 0, 9, 0, 0, 0, 0, 0, 0, '', @p1, 1, 1, 0, 0, @p2, 0, @p2, 0, " &
+                "@p2, 0, @p2, @p2, @p2, 0, @p2, 0, 0, @p2, @p3, @p4, 0)",
+                pEmpresa, pEstado, New Date(1900, 1, 1), pPreparador, pEstadoDespacho)
+        Escalar("INSERT INTO Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre, Articulo_Decimales) VALUES (@p0, 'A1', 'Arroz', 0)", pEmpresa)
+        Escalar("INSERT INTO Inv_Despacho_Detalle (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad_Pedida) " &
+                "VALUES (@p0, 1, 2, 30, 1, 1, 'A1', 4)", pEmpresa)
+    End Sub
+
+    Public Function Tiempo(pEmpresa As Integer, pEstado As String, pUsuario As Integer) As TDespachoTiempo
+        Dim vTiempo As New TDespachoTiempo(Conexion())
+        With vTiempo.Col
+            .Emp_Id = pEmpresa
+            .CEDI_Id = 1
+            .Suc_Id = 2
+            .Pedido_Id = 30
+            .SubPedido_Id = 1
+            .Estado = pEstado
+            .Detalle_Usuario_Id = pUsuario
+        End With
+        Return vTiempo
+    End Function
+End Module
+
+''' <summary>The preparation states the handheld records for a sub-order (TDespachoTiempo).</summary>
+Public Class PreparacionTests
+
+    <Fact>
+    Public Sub Inicio_y_relevo_dejan_historial_y_encabezado_con_el_nuevo_preparador()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AP", "NO", 0)
+
+        Assert.Equal("", Tiempo(vEmpresa, "IN", 5).Insertar_Estado_Sin_Autenticar())
+        Assert.Equal("", Tiempo(vEmpresa, "CA", 6).Insertar_Estado_Sin_Autenticar())
+
+        ' Start by 5, then the handover: CA under the outgoing preparer and IN under the incoming one.
+        Dim vHistorial = String.Join(",", From i In {1, 2, 3}
+                                          Select CStr(Escalar("SELECT Detalle_Estado FROM Inv_Despacho_Tiempo WHERE Emp_Id = @p0 AND Detalle_Id = @p1", vEmpresa, i)) &
+                                                 CStr(Escalar("SELECT Detalle_Usuario_Id FROM Inv_Despacho_Tiempo WHERE Emp_Id = @p0 AND Detalle_Id = @p1", vEmpresa, i)))
+        Assert.Equal("IN5,CA5,IN6", vHistorial)
+        Assert.Equal(6, CInt(Escalar("SELECT Desp_Usuario_Despacha FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal("IN", CStr(Escalar("SELECT Desp_Estado_Despacho FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Cambios_no_permitidos_se_rechazan_sin_escribir_historial()
+        Dim vSinDespacho = Empresa_Nueva()
+        Assert.EndsWith("No existe!", Tiempo(vSinDespacho, "IN", 5).Insertar_Estado_Sin_Autenticar())
+
+        Dim vPreDespacho = Empresa_Nueva()
+        Despacho(vPreDespacho, "PD", "NO", 0)
+        Assert.Contains("PRE-DESPACHO", Tiempo(vPreDespacho, "IN", 5).Insertar_Estado_Sin_Autenticar())
+
+        Dim vEnPreparacion = Empresa_Nueva()
+        Despacho(vEnPreparacion, "AP", "IN", 5)
+        Assert.Equal("El Id del Usuario deber ser diferente de 0", Tiempo(vEnPreparacion, "IN", 0).Insertar_Estado_Sin_Autenticar())
+        Assert.Equal("El SubPedido, ya INICIO su preparacion!", Tiempo(vEnPreparacion, "IN", 6).Insertar_Estado_Sin_Autenticar())
+        Assert.Equal("El usuario no corresponde al preparador del SubPedido!", Tiempo(vEnPreparacion, "PA", 6).Insertar_Estado_Sin_Autenticar())
+        Assert.Equal("El nuevo usuario es el preparador actual!", Tiempo(vEnPreparacion, "CA", 5).Insertar_Estado_Sin_Autenticar())
+
+        For Each vEmpresa In {vPreDespacho, vEnPreparacion}
+            Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Despacho_Tiempo WHERE Emp_Id = @p0", vEmpresa)))
+        Next
+    End Sub
+End Class
+
+''' <summary>Transport guides (TGuia) and the dispatches they carry.</summary>
+Public Class GuiaTests
+
+    Private Function Guia(pEmpresa As Integer, pConCliente As Boolean) As TGuia
+        Dim vGuia As New TGuia(Conexion())
+        vGuia.Col.Initialize()
+        vGuia.Col.Emp_id = pEmpresa
+        vGuia.Col.Suc_id = 1
+        vGuia.Col.Estado = "GU"
+        vGuia.Col.Fec_Crea = Now
+        Dim vDetalle As New DataTable()
+        For Each vColumna In {"Cedi_id", "Suc_id", "Tipo_id", "Documento_id", "SubDocumento_id", "Documento_Bultos", "Orden"}
+            vDetalle.Columns.Add(vColumna)
+        Next
+        If pConCliente Then vDetalle.Columns.Add("Cliente_Id")
+        Dim vFila = vDetalle.NewRow()
+        vFila("Cedi_id") = 1 : vFila("Suc_id") = 2 : vFila("Tipo_id") = "DES"
+        vFila("Documento_id") = 30 : vFila("SubDocumento_id") = 1 : vFila("Documento_Bultos") = 3 : vFila("Orden") = 1
+        If pConCliente Then vFila("Cliente_Id") = 9
+        vDetalle.Rows.Add(vFila)
+        vGuia.Col.Detalle = New DataSet()
+        vGuia.Col.Detalle.Tables.Add(vDetalle)
+        Return vGuia
+    End Function
+
+    Private Function Estado_Despacho(pEmpresa As Integer) As String
+        Return CStr(Escalar("SELECT Desp_Estado FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", pEmpresa)) & "/" &
+               CStr(Escalar("SELECT Guia_id FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", pEmpresa))
+    End Function
+
+    <Fact>
+    Public Sub La_guia_lleva_el_despacho_y_al_borrarla_vuelve_a_aplicado()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AP", "FI", 5)
+        Dim vGuia = Guia(vEmpresa, True)
+
+        Assert.True(vGuia.Insert(), vGuia.MSG_Error)
+        Assert.Equal(1, vGuia.Col.Guia_id)
+        Assert.Equal("CA/1", Estado_Despacho(vEmpresa))
+
+        Assert.True(vGuia.Remove(), vGuia.MSG_Error)
+        Assert.Equal("AP/0", Estado_Despacho(vEmpresa))
+        Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Guia_Detalle WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Guia_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Un_detalle_fallido_deshace_el_encabezado()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AP", "FI", 5)
+        ' A line without its client makes the detail fail after the header was written.
+        Dim vGuia = Guia(vEmpresa, False)
+
+        Assert.False(vGuia.Insert())
+        Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Guia_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal("AP/0", Estado_Despacho(vEmpresa))
+    End Sub
+End Class
