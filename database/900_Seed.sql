@@ -258,3 +258,10 @@ INSERT INTO Seg_Horario_Detalle (Horario_Id, Horario_Dia, Horario_Hora_Entrada, 
 GO
 INSERT INTO Seg_Horario_x_Usuario (Horario_Id, Usuario_Id, HxU_Fec_Actualizacion) VALUES (1, 1, '2024-01-01')
 GO
+
+-- ===== 015 synchronisation services (issue 24) =====
+-- The table a register downloads from the server (WCFSincServertoLocal): the currencies of its
+-- company, the changes since its last sync.
+INSERT INTO PV_Sincroniza_Tablas (Tabla_Nombre, Tabla_Orden, Tabla_Filtros, Tabla_Maximo, Tabla_Nombre_Consecutivo, Tabla_Prioridad)
+VALUES ('Moneda', 1, 'Emp_Id,Moneda_Fec_Actualizacion', 0, '', 'A')
+GO

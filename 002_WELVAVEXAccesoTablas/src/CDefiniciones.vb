@@ -269,6 +269,8 @@ Public Enum TParam
     Id_Tipo_Unidad = Tipo_Unidad
     ' Part 012 (TDistribucion.Cargar_Boletas): the local slips, entered from the supplier's manual cash invoice.
     T_Factura_Contado_Manual = Local
+    ' Part 007 (WCFHandheld): the catalogue lists with no filter beyond company, branch or CEDI.
+    EnteroI = Ninguno
 End Enum
 
 

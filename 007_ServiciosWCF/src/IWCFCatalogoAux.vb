@@ -1015,6 +1015,40 @@ Public Interface IWCFCatalogoAux
 
 #End Region
 
+#Region "PV Alerta"
+
+    <OperationContract()>
+    Function PV_Alerta_Insert(pConexion As String, pDatos As WELVAVEX.AccesoTablas.TRegPVAlerta) As String
+
+    <OperationContract()>
+    Function PVAlerta_Incentivo_Update(pConexion As String, pDatos As WELVAVEX.AccesoTablas.TRegPVAlerta) As String
+
+    <OperationContract()>
+    Function PV_Alerta_Delete(pConexion As String, pEmp_Id As Integer, pPromocion_Id As Integer) As String
+
+    <OperationContract()>
+    Function PV_Alerta_ListKey(pConexion As String, pEmp_Id As Integer, pPromocion_Id As Integer) As WELVAVEX.AccesoTablas.TRegPVAlerta
+
+    <OperationContract()>
+    Function PV_Alerta_Lista(pConexion As String, pParam As WELVAVEX.AccesoTablas.ParamFilter) As List(Of WELVAVEX.AccesoTablas.TRegPVAlerta)
+
+    <OperationContract()>
+    Function PV_Alerta_ListArticulosXAlerta(pConexion As String, pParam As WELVAVEX.AccesoTablas.ParamFilter) As DataSet
+
+    <OperationContract()>
+    Function PV_Alerta_AsociarArticulo(pConexion As String, pAlerta_Id As Integer, pPorcentaje As Double, pData As DataSet) As String
+
+    <OperationContract()>
+    Function PV_Alerta_Actualizar_Datos_Articulos_Asociados(pConexion As String, pData As DataSet) As String
+
+    <OperationContract()>
+    Function PV_Alerta_Agregar_Articulo_Especifico(pConexion As String, pAlerta_Id As Integer, pArticulo_Id As String) As String
+
+    <OperationContract()>
+    Function PV_Alerta_Quitar_Articulo_Especifico(pConexion As String, pAlerta_Id As Integer, pArticulo_Id As String) As String
+
+#End Region
+
 #Region "Incidencia"
 
     <OperationContract()>

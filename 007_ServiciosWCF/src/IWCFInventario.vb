@@ -618,6 +618,9 @@ Public Interface IWCFInventario
     Function ConteoProductos_ScaneaArticuloWeb(pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pConteo_Id As Integer, pTipo As Integer, pArticulo_Id As String) As DataSet
 
     <OperationContract()>
+    Function ConteoProductos_ObtenerPresentacionArticulo(pConexion As String, pEmp_Id As Integer, pArticulo_Id As String) As DataSet
+
+    <OperationContract()>
     Function Lista_Articulos_Busqueda_Toma_Fisica_Web(pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pConteo_Id As Integer, pFiltro As String, pTipo_Id As Integer) As DataSet
 
     <OperationContract()>

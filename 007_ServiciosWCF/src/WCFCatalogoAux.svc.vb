@@ -1439,7 +1439,7 @@ Public Class WCFCatalogoAux
 
     Public Function AXP_Obtener_Precio_Pritarix(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String, ByVal pCliente_Id As Integer, ByVal pSucBase_Id As Integer, ByVal pSucCliente_Id As Integer) As DataSet Implements IWCFCatalogoAux.AXP_Obtener_Precio_Pritarix
         Dim blCat As New TCatalogo
-        Return blCat.AXP_Obtener_Precio_Pritarix(pConexion, pEmp_Id, pArticulo_Id, pCliente_Id, pSucBase_Id, pSucCliente_Id)
+        Return blCat.AXP_Obtener_Precio_Construred(pConexion, pEmp_Id, pArticulo_Id, pCliente_Id, pSucBase_Id, pSucCliente_Id)
     End Function
 
     ''' <summary>

@@ -1,4 +1,4 @@
-Imports LD
+Imports WELVAVEX
 
 <System.ServiceModel.Activation.AspNetCompatibilityRequirements(RequirementsMode:=System.ServiceModel.Activation.AspNetCompatibilityRequirementsMode.Required)>
 Public Class WCFHandheld

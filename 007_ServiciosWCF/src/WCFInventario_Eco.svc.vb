@@ -1,4 +1,4 @@
-Imports LD
+Imports WELVAVEX
 Imports WELVAVEX.ControlBussness
 
 <System.ServiceModel.Activation.AspNetCompatibilityRequirements(RequirementsMode:=System.ServiceModel.Activation.AspNetCompatibilityRequirementsMode.Required)>
@@ -2706,7 +2706,7 @@ Public Class WCFInventario
     End Function
 
     '--Cierres de Caja-Inicio
-    Public Function OperacionCaja_ListCierres_X(pConexion As String, pParam As AccesoTablas.ParamFilter) As DataSet
+    Public Function OperacionCaja_ListCierres_X(pConexion As String, pParam As AccesoTablas.ParamFilter) As DataSet Implements IWCFInventario.OperacionCaja_ListCierres_X
 
         Dim OTInventario As New TInventario
         Dim Resultado As DataSet
@@ -2931,7 +2931,7 @@ Public Class WCFInventario
         Return tRetorno
     End Function
 
-    Public Function Inventario_Eco() As Boolean
+    Public Function Inventario_Eco() As Boolean Implements IWCFInventario.Inventario_Eco
         Return True
     End Function
 End Class

@@ -158,6 +158,7 @@ Public Class TImpuesto_Cuenta_Conta
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"))
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Cadena_id"))
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_id"))
+			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Tipo"))
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Cuenta_Conta"))
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Cuenta_Nombre"))
 			query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Fecha_Crea"))

@@ -836,7 +836,7 @@ Public Class TCompras
         Try
             If ValidarConexion(pConexion) Then
                 Dim oControl As New WELVAVEX.Catalogos.TArticuloXCompra(_Transaccion.Conexion)
-                If Not oControl.ActualizarMinMax(pDatos, pUsuarioModifica) Then
+                If Not oControl.ActualizarMinMax(pDatos) Then
                     AXC_ActualizarMinMax = oControl.MSG_Error
                 End If
             Else

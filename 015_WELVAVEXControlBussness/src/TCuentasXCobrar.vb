@@ -47,9 +47,9 @@ Public Class TCuentasXCobrar
 
             If ValidarConexion(pConexion) = True Then
                 ' Insert and Reimpresion build the receipt object over the receivables connection
-                ' plus the billing transaction. Update, Delete, ListKey and List use only the
-                ' billing connection. Keep each call on the connection its data-access method
-                ' expects.
+                ' plus the billing transaction. Update, Delete, ListKey and List work on the
+                ' billing connection, and every data method reads the billing transaction, so it
+                ' is passed to each of them.
                 Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion.Conexion, _Transaccion_FAS)
                 x.Col = pDatos
                 If Not x.Insert() Then
@@ -85,7 +85,7 @@ ByVal pDatos As TRegRecibo) As String
             If ValidarConexion(pConexion) = True Then
 
                 ' Unlike Insert, this uses only the billing connection.
-                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion)
+                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion, _Transaccion_FAS)
                 x.Col = pDatos
                 If Not x.Modify() Then
                     _Error = x.MSG_Error
@@ -114,7 +114,7 @@ ByVal pDatos As TRegRecibo) As String
 
             If ValidarConexion(pConexion) = True Then
 
-                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion)
+                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion, _Transaccion_FAS)
                 x.Col.Empresa = pEmpresa
                 x.Col.Tipo = pTipo
                 x.Col.Numero = pNumero
@@ -148,7 +148,7 @@ ByVal pDatos As TRegRecibo) As String
         Try
             If ValidarConexion(pConexion) Then
 
-                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion)
+                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion, _Transaccion_FAS)
                 With x.Col
                     .Empresa = pEmpresa
                     .Tipo = pTipo
@@ -214,7 +214,7 @@ ByVal pDatos As TRegRecibo) As String
 
             If ValidarConexion(pConexion) Then
 
-                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion)
+                Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion, _Transaccion_FAS)
                 If x.List(pParam) Then
                     _Ds = x.Data
                 Else

@@ -605,8 +605,8 @@ Partial Public Class TInventario
                 Dim oDespacho As New WELVAVEX.CentroDistribucion.TDespacho(_Transaccion.Conexion)
                 ' Company and branch come from pParam, not from separate arguments. The same
                 ' pParam is also passed to Enviar_Factura_Email.
-                oDespacho.col.Emp_Id = pParam.Empresa()
-                oDespacho.col.Suc_Id = pParam.Sucursal()
+                oDespacho.col.Emp_Id = pParam.Empresa
+                oDespacho.col.Suc_Id = pParam.Sucursal
                 If oDespacho.Enviar_Factura_Email(pDetalle, pParam, pPrefactura_Id) = False Then
                     resultado = oDespacho.MSG_Error
                 End If

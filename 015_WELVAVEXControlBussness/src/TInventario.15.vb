@@ -512,7 +512,7 @@ Partial Public Class TInventario
 
                 Dim Tabla As New WELVAVEX.Facturacion.TDevolucion(_Transaccion.Conexion)
                 Tabla.Data = pDatos
-                If Not Tabla.Insert_Devolucion Then
+                If Not Tabla.Insert Then
                     MSG_Error = Tabla.MSG_Error
                 Else
                     MSG_Error = "ID:" & Tabla.Caja.Devolucion

@@ -20,6 +20,10 @@ Public Class TSincronizacion
     Protected _Suc_id As Integer
     Protected _Caja_id As Integer
     Protected _Bodega_id As Integer
+    ' Set only for the length of one SincronizacionInicial_ServerToLocal_Data call or one
+    ' Sincronizacion_ServerToLocal_Data call with pObtenerCantidad.
+    Protected _Inicial As Boolean
+    Protected _ObtenerCantidad As Boolean
 
 
     Public Sub New(pConexion As Acceso_Generico)
@@ -81,6 +85,110 @@ Public Class TSincronizacion
             Return False
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' The configured tables in Tabla_Orden order, each with this register's last sync date and
+    ''' sequence (NULL for a table the register never synced). On success, _Data holds that table.
+    ''' </summary>
+    Public Function Sinc_ServerToLocal_Tablas(pEmp_id As Integer, pSuc_id As Integer, pCaja_id As Integer) As Boolean
+
+        Try
+
+            Dim _Q_Tablas As New TQuery(_Conexion)
+            Dim _J_Caja As New TJoin(TTipoJoin.LeftJoin, "PV_Sincroniza_Tablas_Caja", "B", True)
+            With _J_Caja
+                .Where(New TField("A", "Tabla_Nombre"), 0, New TField("B", "Tabla_Nombre"))
+                .Where(New TField("B", "Emp_id"), 0, New TValue(pEmp_id))
+                .Where(New TField("B", "Suc_id"), 0, New TValue(pSuc_id))
+                .Where(New TField("B", "Caja_id"), 0, New TValue(pCaja_id))
+            End With
+
+            _Q_Tablas.Selected(New TField("A", "Tabla_Nombre"))
+            _Q_Tablas.Selected(New TField("B", "Tabla_Fec_Sincroniza"))
+            _Q_Tablas.Selected(New TField("B", "Tabla_Consecutivo"))
+            _Q_Tablas.From(New TFrom("PV_Sincroniza_Tablas", "A", True))
+            _Q_Tablas.From(_J_Caja)
+
+            _Q_Tablas.OrdenBy("A", "Tabla_Orden")
+
+            If _Q_Tablas.Open Then
+                _Data.Tables.Clear()
+                _Data.Tables.Add(_Q_Tablas.Data)
+                Return True
+            End If
+
+            WELVAVEX.MENSAJES.Save_Msg(Me, _Q_Tablas.MSG_Error, "Sinc_ServerToLocal_Tablas")
+            _MsgError = _Q_Tablas.MSG_Error
+            Return False
+
+        Catch ex As Exception
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The tables of one sync priority (Tabla_Prioridad: the A, B or C whose intervals the general
+    ''' parameters Intervalo_Sinc_ServertoLocal_Prioridad_* hold), in Tabla_Orden order.
+    ''' </summary>
+    Public Function Sinc_ServerToLocal_Tablas_Prioridad(pPrioridad As String) As Boolean
+
+        Try
+
+            Dim _Q_Tablas As New TQuery(_Conexion)
+
+            _Q_Tablas.Selected(New TField("A", "Tabla_Nombre"))
+            _Q_Tablas.From(New TFrom("PV_Sincroniza_Tablas", "A", True))
+            _Q_Tablas.Where(New TField("A", "Tabla_Prioridad"), 0, New TValue(pPrioridad))
+
+            _Q_Tablas.OrdenBy("A", "Tabla_Orden")
+
+            If _Q_Tablas.Open Then
+                _Data.Tables.Clear()
+                _Data.Tables.Add(_Q_Tablas.Data)
+                Return True
+            End If
+
+            WELVAVEX.MENSAJES.Save_Msg(Me, _Q_Tablas.MSG_Error, "Sinc_ServerToLocal_Tablas_Prioridad")
+            _MsgError = _Q_Tablas.MSG_Error
+            Return False
+
+        Catch ex As Exception
+            WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Same run as the overload without pObtenerCantidad. When it is True, each table comes back
+    ''' as one row, Cantidad, counting the rows the pass would send, instead of the rows.
+    ''' </summary>
+    Public Function Sincronizacion_ServerToLocal_Data(pTable As String, pEmp_id As Integer, pSuc_id As Integer, pCaja_id As Integer, pBodega_Id As Integer, pIntento As Integer, pTablaCampos As String, pObtenerCantidad As Boolean) As Boolean
+        _ObtenerCantidad = pObtenerCantidad
+        Try
+            Return Sincronizacion_ServerToLocal_Data(pTable, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos)
+        Finally
+            _ObtenerCantidad = False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The initial load of a register: the same run as Sincronizacion_ServerToLocal_Data, but
+    ''' every table is read as on a first sync (1900/01/01), whatever date the register last
+    ''' recorded. The stored sequence still drives batches from pIntento 2 on.
+    ''' </summary>
+    Public Function SincronizacionInicial_ServerToLocal_Data(pTable As String, pEmp_id As Integer, pSuc_id As Integer, pCaja_id As Integer, pBodega_Id As Integer, pIntento As Integer, pTablaCampos As String) As Boolean
+        _Inicial = True
+        Try
+            Return Sincronizacion_ServerToLocal_Data(pTable, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos)
+        Finally
+            _Inicial = False
+        End Try
     End Function
 
     ''' <summary>
@@ -992,7 +1100,8 @@ Public Class TSincronizacion
 
             If _Q_Datos.RowCount > 0 Then
 
-                _FechaUltimaSinc = _Q_Datos.Data.Rows(0).Item("Tabla_Fec_Sincroniza")
+                ' The initial load keeps 1900/01/01: every table goes as on a first sync.
+                If _Inicial = False Then _FechaUltimaSinc = _Q_Datos.Data.Rows(0).Item("Tabla_Fec_Sincroniza")
 
                 ' The stored sequence is used only when pIntento is above 1. A first attempt
                 ' always starts from 0 even when a sequence was saved earlier, while the stored
@@ -1760,15 +1869,34 @@ Public Class TSincronizacion
                 ' filtered against 1200. On attempt 1 the filter value is 0, so batching starts
                 ' again from the lowest sequences.
                 _Q_Datos.Where(New TField("A", pNombre_Consecutivo), 2, New TValue(_Consecutivo))
-                ' Top is set only together with a named sequence column, so an unordered cap never
-                ' occurs.
-                _Q_Datos.Top = pMaximo
-                ' The ordering makes Top take the lowest sequence values that pass the filter, so
-                ' each batch follows on from the value it was given.
-                _Q_Datos.OrdenBy("A", pNombre_Consecutivo)
+                ' A count covers every pending row, so it takes neither the cap nor the order.
+                If _ObtenerCantidad = False Then
+                    ' Top is set only together with a named sequence column, so an unordered cap
+                    ' never occurs.
+                    _Q_Datos.Top = pMaximo
+                    ' The ordering makes Top take the lowest sequence values that pass the filter,
+                    ' so each batch follows on from the value it was given.
+                    _Q_Datos.OrdenBy("A", pNombre_Consecutivo)
+                End If
 
             End If
 
+        End If
+
+        ' With pObtenerCantidad the table's name carries one row, Cantidad: how many rows this
+        ' pass would send.
+        If _ObtenerCantidad = True Then
+            Dim _Q_Cantidad As New TQuery(_Conexion)
+            _Q_Cantidad.Selected(New TCount(New TAsterisco(), "Cantidad"))
+            _Q_Cantidad.From(New TFrom(_Q_Datos, "Q"))
+            If _Q_Cantidad.Open Then
+                _Q_Cantidad.Data.TableName = pTable
+                _Data.Tables.Add(_Q_Cantidad.Data)
+            Else
+                _MsgError = _Q_Cantidad.MSG_Error
+                WELVAVEX.MENSAJES.Save_Msg(Me, _MsgError & " (" & pTable & ")", "Sincronizacion_ServerToLocal_Tabla")
+            End If
+            Exit Sub
         End If
 
         ' Only a non-empty result is added to _Data, under the table's own name. An empty result

@@ -25,3 +25,11 @@ End Enum
 Public Enum TipoTF_Conteo
     CONTEO_TF_A_FISICO = TFTipo.Fisico_Distribuido
 End Enum
+
+''' <summary>
+''' Conteo_Tipo of an entry count: the document it counts. 1 a purchase order (the type the façade
+''' sets when a local order resolves to a purchase order).
+''' </summary>
+Public Enum OrigenDocumento
+    OrdenCompra = 1
+End Enum

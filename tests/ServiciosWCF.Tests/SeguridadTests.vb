@@ -4,6 +4,9 @@ Imports WELVAVEX.AccesoTablas
 Imports Xunit
 Imports ServiciosWCF
 
+' The fixtures of every class write into the one Mono registry folder: classes run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The service reads the Maestro system's connection from the registry, as the site does: the
 ''' fixture writes HKLM\Software\CyvoDor\Config\Maestro in a Mono registry folder of its own.

@@ -1,0 +1,62 @@
+-- Tables of the Inventario services (007 WCFInventario/WCFInventarioAux/WCFHandheld over 015 TInventario)
+-- that no other script creates. SQL Server script; one statement per batch.
+-- Inv_Ajuste_Costo_*: cost adjustments (025 TAjusteCosto); the next Ajuste_Id is the max of header and history.
+CREATE TABLE Inv_Ajuste_Costo_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Consecutivo int NULL,
+    Ajuste_Tipo int NULL, Ajuste_Comentario varchar(500) NULL, Ajuste_Estado varchar(10) NULL,
+    Ajuste_Usuario_Crea int NULL, Ajuste_Fecha_Crea datetime NULL, Ajuste_Usuario_Aplica int NULL, Ajuste_Fecha_Aplica datetime NULL,
+    Ajuste_Costo_Actual float NULL, Ajuste_Costo_Nuevo float NULL, Ajuste_Costo_Diferencia float NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Ajuste_Id)
+)
+GO
+CREATE TABLE Inv_Ajuste_Costo_Encabezado_Hist (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Consecutivo int NULL,
+    Ajuste_Tipo int NULL, Ajuste_Comentario varchar(500) NULL, Ajuste_Estado varchar(10) NULL,
+    Ajuste_Usuario_Crea int NULL, Ajuste_Fecha_Crea datetime NULL, Ajuste_Usuario_Aplica int NULL, Ajuste_Fecha_Aplica datetime NULL,
+    Ajuste_Costo_Actual float NULL, Ajuste_Costo_Nuevo float NULL, Ajuste_Costo_Diferencia float NULL
+)
+GO
+CREATE TABLE Inv_Ajuste_Costo_Detalle (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Suc_Id_Detalle int NULL, Detalle_Id int NOT NULL,
+    Articulo_Id varchar(50) NULL, Articulo_Existencia float NULL, Detalle_Costo_Actual float NULL, Detalle_Costo_Nuevo float NULL,
+    Detalle_Diferencia_Costo float NULL, Detalle_Codigo_Hijo varchar(50) NULL, Detalle_Codigo_Padre varchar(50) NULL,
+    Detalle_Hijo_Hereda_Precio bit NULL, Detalle_Considera_Existencia bit NULL, Detalle_Factor_Unitario int NULL, Detalle_Modifica_Precio bit NULL
+)
+GO
+-- Inv_Categoria_Conteo_*: physical counts by category (025 TCategoriaConteo).
+CREATE TABLE Inv_Categoria_Conteo_Encabezado (
+    Emp_id int NOT NULL, Suc_id int NOT NULL, Bodega_id int NOT NULL, Categoria_Conteo_id bigint NOT NULL,
+    Categoria_Conteo_Comentario varchar(500) NULL, Categoria_Conteo_Fecha datetime NULL, Categoria_Conteo_Estado varchar(10) NULL,
+    Categoria_Conteo_Fecha_Aplica datetime NULL, Usuario_Id int NULL, Categoria_Conteo_Usuario_Aplica int NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Bodega_id, Categoria_Conteo_id)
+)
+GO
+CREATE TABLE INV_Categoria_Conteo_Detalle (
+    Emp_id int NOT NULL, Suc_id int NOT NULL, Bodega_id int NOT NULL, Categoria_Conteo_id bigint NOT NULL, Detalle_Id int NOT NULL,
+    Categoria_Id int NULL, Detalle_Conteo_Existencia float NULL, Detalle_Conteo_Cantidad float NULL, Detalle_Conteo_Diferencia float NULL,
+    Detalle_Observaciones varchar(500) NULL
+)
+GO
+-- Calculo_Factura: the invoices of an import costing (025 TCalculoFactura).
+CREATE TABLE Calculo_Factura (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Calculo_Id bigint NOT NULL, Factura_Id bigint NOT NULL,
+    Factura_moneda_id int NULL, Factura_proveedor_id int NULL, Factura_tipo int NULL, Factura_cxp bit NULL,
+    Factura_subtotal_gravado float NULL, Factura_subtotal_exento float NULL, Factura_desc_gravado float NULL, Factura_desc_exento float NULL,
+    Factura_impuesto float NULL, Factura_total float NULL, Factura_fecha datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Calculo_Id, Factura_Id)
+)
+GO
+-- Sucursal_Operacion*: a branch's business day, opened and closed (020 TOperacionSucursal).
+CREATE TABLE Sucursal_Operacion (
+    Emp_id int NOT NULL, Suc_id int NOT NULL, Operacion_id int NOT NULL,
+    Operacion_Usuario_Apertura int NULL, Operacion_Fecha_Apertura datetime NULL, Operacion_Usuario_Cierre int NULL,
+    Operacion_Fecha_Cierre datetime NULL, Operacion_Estado varchar(10) NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Operacion_id)
+)
+GO
+CREATE TABLE Sucursal_Operacion_Detalle (
+    Emp_id int NOT NULL, Suc_id int NOT NULL, Operacion_id int NOT NULL, Linea_id int NOT NULL,
+    Detalle_Tipo_Operacion varchar(10) NULL, Detalle_Tipo_Entidad varchar(10) NULL, Detalle_Entidad_id int NULL,
+    Detalle_Tipo_documento varchar(10) NULL, Detalle_Documento_Id bigint NULL
+)
+GO
