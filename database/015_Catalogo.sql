@@ -82,3 +82,136 @@ CREATE TABLE Impuesto (
     Impuesto_Aplica_Compra bit NULL
 )
 GO
+-- ---- CatalogoMasTests: supplier contacts, payment authorizers per branch, till resolutions ----
+CREATE TABLE Proveedor_Contacto (
+    Emp_Id int NOT NULL,
+    Prov_Id int NOT NULL,
+    Contacto_Id int NOT NULL,
+    Contacto_Nombre varchar(100) NULL,
+    Contacto_Puesto varchar(100) NULL,
+    Contacto_Email varchar(100) NULL,
+    Contacto_Celular varchar(30) NULL,
+    Contacto_Fax varchar(30) NULL,
+    Contacto_Telefono varchar(30) NULL,
+    Contacto_Ext varchar(10) NULL,
+    Contacto_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Prov_Id, Contacto_Id)
+)
+GO
+CREATE TABLE Autorizador_Servicio_x_Sucursal (
+    Emp_Id int NOT NULL,
+    Autorizador_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    AxS_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Autorizador_Id, Suc_Id)
+)
+GO
+CREATE TABLE Caja_Resolucion (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Caja_Id int NOT NULL,
+    SubDoc_Tipo_Consecutivo varchar(10) NOT NULL,
+    Detalle_Id int NOT NULL,
+    Serie_Id varchar(20) NULL,
+    Resolucion_Id varchar(50) NULL,
+    Resolucion_Fecha datetime NULL,
+    Resolucion_Fec_Ingreso datetime NULL,
+    Resolucion_Doc_Inicio int NULL,
+    Resolucion_Doc_Final int NULL,
+    Resolucion_Estado varchar(2) NULL,
+    Resolucion_Fec_Vencimiento datetime NULL,
+    Resolucion_Tipo_Comprobante_FE varchar(10) NULL,
+    Usuario_Id int NULL,
+    Resolucion_Establecimiento int NULL,
+    Resolucion_Punto_Emision int NULL,
+    Fec_Ult_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id, SubDoc_Tipo_Consecutivo, Detalle_Id)
+)
+GO
+CREATE TABLE Empleado (
+    Empleado_Id int NOT NULL PRIMARY KEY,
+    Empleado_Identificador varchar(50) NULL,
+    Empleado_Nombre varchar(150) NULL,
+    Empleado_Registro_Huella_Obligatorio bit NULL
+)
+GO
+CREATE TABLE Caja (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Caja_Id int NOT NULL,
+    Bodega_Apartado int NULL,
+    Bodega_Factura int NULL,
+    Cliente_Id int NULL,
+    Tipo_Id int NULL,
+    SubDoc_Id int NULL,
+    Vendedor_Id int NULL,
+    Caja_Nombre varchar(100) NULL,
+    Caja_Factura bigint NULL,
+    Caja_Devolucion bigint NOT NULL DEFAULT 0,
+    Caja_Recibo bigint NULL,
+    Caja_Operacion bigint NULL,
+    Caja_Muestra_Error bit NULL,
+    Caja_Utilizada bit NULL,
+    Caja_Host varchar(100) NULL,
+    Caja_Apartado_Pago bit NULL,
+    Caja_Facturacion_Negativa bit NULL,
+    Caja_Facturacion_Pago bit NULL,
+    Caja_Cantidad_Maxima_Linea decimal(18,4) NULL,
+    Caja_Monto_Maximo_Linea decimal(18,4) NULL,
+    Caja_Monto_Maximo_Facturado decimal(18,4) NULL,
+    Caja_Monto_Maximo_Acumulado decimal(18,4) NULL,
+    Caja_Monto_Maximo_Acumulado_Bloqueo decimal(18,4) NULL,
+    Caja_Fec_Actualizacion datetime NULL,
+    Caja_Express bit NULL,
+    Caja_Apartado bigint NULL,
+    Caja_Enviar_Facturas_MonitorDesp bit NULL,
+    Caja_Fec_Ult_Cierre_Z datetime NOT NULL DEFAULT '1900-01-01',
+    Caja_Fec_Ult_Cierre_Z_Mensual datetime NOT NULL DEFAULT '1900-01-01',
+    Caja_Journal bit NULL,
+    Caja_Transaccion_Ficohsa bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id)
+)
+GO
+CREATE TABLE SubDocumento (
+    Emp_Id int NOT NULL,
+    SubDoc_Id int NOT NULL,
+    SubDoc_Nombre varchar(100) NULL,
+    PRIMARY KEY (Emp_Id, SubDoc_Id)
+)
+GO
+CREATE TABLE Articulo_Sugerido (
+    Emp_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Sustituto_Id varchar(50) NOT NULL,
+    Articulo_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id, Sustituto_Id)
+)
+GO
+CREATE TABLE Articulo_X_Bodega (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Bodega_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    AxB_Comprometido decimal(18,4) NULL,
+    AxB_Existencia decimal(18,4) NULL,
+    AxB_Existencia_Consignacion decimal(18,4) NULL,
+    AxB_Existencia_Firme decimal(18,4) NULL,
+    AxB_Posicion_A1 varchar(50) NULL,
+    AxB_Posicion_A2 varchar(50) NULL,
+    AxB_Posicion_A3 varchar(50) NULL,
+    AxB_Posicion_B1 varchar(50) NULL,
+    AxB_Posicion_B2 varchar(50) NULL,
+    AxB_Posicion_B3 varchar(50) NULL,
+    AxB_Posicion_A1_id int NULL,
+    AxB_Posicion_A2_id int NULL,
+    AxB_Posicion_A3_id int NULL,
+    AxB_Posicion_B1_id int NULL,
+    AxB_Posicion_B2_id int NULL,
+    AxB_Posicion_B3_id int NULL,
+    AxB_Promedio_Diario decimal(18,4) NULL,
+    AxB_Promedio_Estacion decimal(18,4) NULL,
+    AxB_Activo bit NULL,
+    AxB_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
+)
+GO

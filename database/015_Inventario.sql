@@ -60,3 +60,29 @@ CREATE TABLE Sucursal_Operacion_Detalle (
     Detalle_Tipo_documento varchar(10) NULL, Detalle_Documento_Id bigint NULL
 )
 GO
+-- Recibo: the till receipts (020 TRecibo); opening a branch day reads their last number.
+CREATE TABLE Recibo (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Caja_Id int NOT NULL, Recibo_Id int NOT NULL, Cierre_Id int NULL, Operacion_id int NULL,
+    Suc_Documento int NULL, Caja_Documento int NULL, Documento_Id int NULL, Recibo_Fecha datetime NULL, Recibo_Total float NULL,
+    Cliente_Id int NULL, Usuario_id int NULL, Recibo_FP_Efectivo float NULL, Recibo_FP_Tarjeta float NULL, Recibo_FP_Cheque float NULL,
+    Recibo_FP_Monedero float NULL, Recibo_FP_NotaCredito float NULL, Recibo_FP_Cupon float NULL, Recibo_Redondeo float NULL,
+    Saldo_Anterior float NULL, Guid varchar(50) NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id, Recibo_Id)
+)
+GO
+-- The branch points at its open business day (020 TOperacionSucursal.ActualizarSucursal).
+ALTER TABLE Sucursal ADD Operacion_id int NULL
+GO
+-- Pedido_Encabezado: store orders to the CEDI (025 TPedido).
+CREATE TABLE Pedido_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Pedido_Id int NOT NULL, CEDI_Id int NULL, Bodega_Cedi int NULL, Orden_Id int NULL,
+    Pedido_Tipo int NULL, Pedido_Prefactura int NULL, Pedido_Costo_Bruto float NULL, Pedido_Descuento float NULL, Pedido_Impuesto float NULL,
+    Pedido_Costo_Neto float NULL, Pedido_Estado varchar(10) NULL, Pedido_Usuario_Crea int NULL, Pedido_Fecha_Crea datetime NULL,
+    Pedido_Fecha_Aplica datetime NULL, Pedido_Usuario_Aplica int NULL, Pedido_Fecha_Anula datetime NULL, Pedido_Usuario_Anula int NULL,
+    Pedido_Fecha_Prepara datetime NULL, Pedido_Usuario_Prepara int NULL, Pedido_Lineas int NULL, Pedido_Cantidad int NULL,
+    Pedido_Costo_Neto_Dolar float NULL, Pedido_Tipo_Transito varchar(10) NULL, Pedido_Observacion varchar(255) NULL, Pedido_Sugerido bit NULL,
+    Tipo_PVD int NULL, Pedido_Saldo_CEDI bit NULL, Pedido_Estado_Interfaz varchar(10) NULL, Tipo_Articulo_Id int NULL, Pedido_Transporte bit NULL,
+    Cliente_Id int NULL, Prov_Id int NULL, Agencia_Id int NULL, Pedido_Factura_Directo bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Pedido_Id)
+)
+GO

@@ -265,3 +265,20 @@ GO
 INSERT INTO PV_Sincroniza_Tablas (Tabla_Nombre, Tabla_Orden, Tabla_Filtros, Tabla_Maximo, Tabla_Nombre_Consecutivo, Tabla_Prioridad)
 VALUES ('Moneda', 1, 'Emp_Id,Moneda_Fec_Actualizacion', 0, '', 'A')
 GO
+-- ===== 015 Catalogo services, more jobs (issue 21, CatalogoMasTests) =====
+-- PV_Servicio is created by 021_FacturacionElectronica.sql, which runs after 015_Catalogo.sql:
+-- the columns TServicio writes and reads are added here.
+ALTER TABLE PV_Servicio ADD Servicio_Donacion bit NULL
+GO
+ALTER TABLE PV_Servicio ADD Tipo_Express bit NULL
+GO
+ALTER TABLE PV_Servicio ADD Tipo_Punto_Venta bit NULL
+GO
+ALTER TABLE PV_Servicio ADD Servicio_Fec_Actualizacion datetime NULL
+GO
+-- Company 7015 of CatalogoMasTests: its company parameters are read joined to Empresa, and a till
+-- (Caja_Insert) reads the company's Formato_Pais.
+INSERT INTO Empresa (Emp_Id, Emp_Nombre) VALUES (7015, 'Empresa 7015')
+GO
+INSERT INTO Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor, Parametro_Fec_Actualizacion) VALUES (7015, 'Formato_Pais', '2', '2024-01-01')
+GO

@@ -271,6 +271,32 @@ Public Enum TParam
     T_Factura_Contado_Manual = Local
     ' Part 007 (WCFHandheld): the catalogue lists with no filter beyond company, branch or CEDI.
     EnteroI = Ninguno
+    ''' <summary>Part 023 (TBitacoraInterfaz): the CEDI log entries of one document reference.</summary>
+    Documento_Referencia = 58
+    ' Other names part 015 (TInterfazCedi) uses for it.
+    CEFA_ENTREGA = Documento_Referencia
+    BITACORA_CEDI = Documento_Referencia
+    ITF_SELTAVEX = Documento_Referencia
+    Combo = Documento_Referencia
+    Estado_Registro = Documento_Referencia
+    Sucursales = Documento_Referencia
+    Filtro_Tabla_Fuente = Documento_Referencia
+    FiltroDocumento = Documento_Referencia
+End Enum
+
+''' <summary>Record state as part 015 (TInterfazCedi) passes it to filters and updates.</summary>
+Public Enum TEstado
+    Activo = 1
+    Preparado = 2
+End Enum
+
+Public Enum Estados
+    Activo = TEstado.Activo
+End Enum
+
+''' <summary>Mov_Tipo_Ajuste values; 3 is the transfer part 025 (TMovimiento) checks for.</summary>
+Public Enum ListTipoAjuste
+    Traslados = 3
 End Enum
 
 

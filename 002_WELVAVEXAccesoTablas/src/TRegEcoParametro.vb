@@ -214,6 +214,9 @@ Public Class TRegEcoParametro
         End Set
     End Property
 
+    Public Property Cliente_Id As Integer
+    Public Property Zona_Id As Integer
+
     Public Property Call_Center() As String
         Get
             Return _Call_Center

@@ -159,7 +159,11 @@ Public Class TRegExp_Suborden_Encabezado_Par
         _Mov_Id = 0
         _Fec_Imprime = ("1900/01/01")
         _EstatusNombre = ""
+        _Padre_Id = 0
 
     End Sub
+
+    ''' <summary>The order this sub-order hangs from (a support order's parent).</summary>
+    Public Property Padre_Id As Integer
 End Class
 End Namespace

@@ -953,6 +953,11 @@ Public Enum TTipo_Unidad_Medida
     ' Names the callers use for the same measures.
     Peso = UM_Peso
     Volumen = UM_Volumen
+    ' Names part 015 (TInterfazCedi) uses for the dispatch units it reads by 3 and 4.
+    Piezas = UM_Peso
+    Bultos = UM_Volumen
+    PresentacionComercial = UM_Peso
+    UnidadControl = UM_Volumen
 End Enum
 
 Public Enum TTipo_Operacion

@@ -277,6 +277,34 @@ Public Class TSegMenuOpcionesXUsuario
             Return ldt_response
         End Try
     End Function
+    ''' <summary>
+    ''' The menu options (TRegSegMenuOpciones) whose Opcion_Id is in pOpciones, a comma-separated list,
+    ''' for the picking screens. Empty list when none match, Nothing on error.
+    ''' </summary>
+    Public Function Picking_Obtener_Opciones_Menu(ByVal pOpciones As String) As List(Of Object)
+        Try
+            Dim Comm As New TQuery(_Transaccion.Conexion)
+            Comm.Selected(New TField("MO", "Modulo_Id"))
+            Comm.Selected(New TField("MO", "Menu_Id"))
+            Comm.Selected(New TField("MO", "Opcion_Id"))
+            Comm.Selected(New TField("MO", "Opcion_Nombre"))
+            Comm.Selected(New TField("MO", "Opcion_Url"))
+            Comm.From(New TFrom("Seg_Menu_Opciones", "MO", True))
+            Comm.Where(New TField("MO", "Opcion_Id"), OperadoresFiltros._in, New TConjunto(pOpciones))
+            If Not Comm.Open Then
+                Save_Msg(Me, Comm.MSG_Error, "Picking_Obtener_Opciones_Menu")
+                Return Nothing
+            End If
+            Dim Lista As New List(Of Object)
+            For Each Row As DataRow In Comm.Data.Rows
+                Lista.Add(New TRegSegMenuOpciones With {.Modulo_Id = Row("Modulo_Id"), .Menu_Id = Row("Menu_Id"), .Opcion_Id = Row("Opcion_Id"), .Nombre = Row("Opcion_Nombre"), .Url = Row("Opcion_Url")})
+            Next
+            Return Lista
+        Catch ex As Exception
+            Save_Msg(Me, ex.Message, "Picking_Obtener_Opciones_Menu")
+            Return Nothing
+        End Try
+    End Function
     Public Function Lista(ByVal pUsuarioID As Integer, ByVal pMenuId As Integer) As System.Data.DataTable
         Dim ldt_response As New DataTable
         Try

@@ -100,7 +100,7 @@ Public Class WCFPlanLealtad
     ''' <returns>Datos del Socio Frecuente</returns>
     Function Socio_Frecuente_Ingreso_Ecommerce(ByVal pConexion As String, ByVal pID_Ingreso As String, ByVal pClave As String) As WELVAVEX.AccesoTablas.TRegSocioFrecuente Implements IWCFPlanLealtad.Socio_Frecuente_Ingreso_Ecommerce
         Dim _Func As New WELVAVEX.ControlBussness.TPlanLealtad
-        Return _Func.Socio_Frecuente_Ingreso_Ecommerce(pConexion, pID_Ingreso, pClave)
+        Return _Func.Socio_Frecuente_Ingreso_Ecommerce(pID_Ingreso, pClave)
     End Function
 
     ''' <summary>

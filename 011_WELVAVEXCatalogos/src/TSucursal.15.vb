@@ -154,4 +154,63 @@ Partial Public Class TSucursal
         End Try
     End Function
 
+    ''' <summary>
+    ''' Branches holding a sub-order of one call-center order that the user may work in
+    ''' (Seg_Sucursal_X_Usuario). Empty list when none, Nothing on error.
+    ''' </summary>
+    Public Function Picking_Obtener_Sucursales_Orden_Seg_Usuario(pOrden_Id As Integer, pCC_Id As Integer, pEmp_Id As Integer, pUsuario_Id As Integer) As List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+        Dim mQuery As New TQuery(_Transaccion.Conexion)
+        mQuery.From(New TFrom("Exp_Suborden_Encabezado_Par", "B", True))
+        mQuery.Where(New TField("B", "Orden_Id"), , New TValue(pOrden_Id))
+        Return Sucursales_Usuario(mQuery, pEmp_Id, pCC_Id, pUsuario_Id, "Picking_Obtener_Sucursales_Orden_Seg_Usuario")
+    End Function
+
+    ''' <summary>
+    ''' Branches of the call center's delivery zones (Exp_Sucursal_x_Zona) that the user may work in.
+    ''' Empty list when none, Nothing on error.
+    ''' </summary>
+    Public Function Obtener_Sucursales_X_Call_Center(pUsuario_Id As Integer, pEmp_Id As Integer, pCC_Id As Integer) As List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+        Dim mQuery As New TQuery(_Transaccion.Conexion)
+        mQuery.From(New TFrom("Exp_Sucursal_x_Zona", "B", True))
+        Return Sucursales_Usuario(mQuery, pEmp_Id, pCC_Id, pUsuario_Id, "Obtener_Sucursales_X_Call_Center")
+    End Function
+
+    ''' <summary>
+    ''' Distinct branches (A) of the rows of table B (Emp_Id, CC_Id, Suc_Id) that the user holds.
+    ''' </summary>
+    Private Function Sucursales_Usuario(mQuery As TQuery, pEmp_Id As Integer, pCC_Id As Integer, pUsuario_Id As Integer, pMetodo As String) As List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+        Try
+            Dim mSucursales As New List(Of WELVAVEX.AccesoTablas.TRegSucursal)
+            mQuery.Distinct = True
+            mQuery.Selected(New TField("A", "Emp_Id", "EmpId"))
+            mQuery.Selected(New TField("A", "Suc_Id", "Id"))
+            mQuery.Selected(New TField("A", "Suc_Nombre", "Nombre"))
+            mQuery.From(New TFrom("Sucursal", "A", True))
+            mQuery.From(New TFrom("Seg_Sucursal_X_Usuario", "U", True))
+
+            mQuery.Where(New TField("B", "Emp_Id"), , New TValue(pEmp_Id))
+            mQuery.Where(New TField("B", "CC_Id"), , New TValue(pCC_Id))
+            mQuery.Where(New TField("U", "Usuario_Id"), , New TValue(pUsuario_Id))
+            mQuery.Where(New TField("A", "Emp_Id"), , New TField("B", "Emp_Id"))
+            mQuery.Where(New TField("A", "Suc_Id"), , New TField("B", "Suc_Id"))
+            mQuery.Where(New TField("U", "Emp_Id"), , New TField("A", "Emp_Id"))
+            mQuery.Where(New TField("U", "Suc_Id"), , New TField("A", "Suc_Id"))
+
+            If mQuery.Open Then
+                For Each A As DataRow In mQuery.Data.Rows
+                    mSucursales.Add(New AccesoTablas.TRegSucursal With {.Emp_Id = A("EmpId"), .Suc_Id = A("Id"), .Nombre = A("Nombre")})
+                Next
+                Return mSucursales
+            Else
+                MENSAJES.Save_Msg(Me, mQuery.MSG_Error, pMetodo)
+                _MsgError = mQuery.MSG_Error
+                Return Nothing
+            End If
+        Catch ex As Exception
+            MENSAJES.Save_Msg(Me, ex.Message, pMetodo)
+            _MsgError = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
 End Class

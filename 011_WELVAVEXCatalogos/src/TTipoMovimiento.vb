@@ -175,6 +175,17 @@ Public Class TTipoMovimiento : Inherits TManagerTable
 
     End Function
     ''' <summary>
+    ''' The name of one movement type (ListKey by company and type); "" when there is no such type.
+    ''' A failed query throws.
+    ''' </summary>
+    Public Function Tipo_Mov_Nombre(ByVal pEmp_Id As Integer, ByVal pTipo_Id As Integer) As String
+        _Cols.Emp_Id = pEmp_Id
+        _Cols.Tipo_Id = pTipo_Id
+        If ListKey() Then Return _Cols.Nombre
+        If _MsgError <> "" Then Throw New Exception(_MsgError)
+        Return ""
+    End Function
+    ''' <summary>
     ''' Fills the data set with ID and Nombre for selection lists, ordered by name. Returns True
     ''' even when nothing matches, and Eof tells the caller the list is empty. Inactive types are
     ''' included except under CboVNV_Filtro.

@@ -667,7 +667,7 @@ Public Class TEcommerce
             _TEcoArticulo = New TEcoArticulo(_Transaccion.Conexion)
             _TEcoArticulo.Col.Emp_Id = pEmp_Id
             _TEcoArticulo.Col.Categoria_Id = pCategoria
-            LEcoArtic = _TEcoArticulo.Consultar_Articulo_Por_Categoria(pSuc_Id)
+            LEcoArtic = _TEcoArticulo.Consultar_Articulo_Por_Categoria_SubCategoria(pSuc_Id, Nothing)
         End If
 
         _Transaccion.Conexion.Close()
@@ -684,7 +684,7 @@ Public Class TEcommerce
             ' This search sets Nombre, not Nombre_Corto as the plain name search does, together
             ' with the category.
             _TEcoArticulo.Col.Nombre = pArticuloNombre
-            LEcoArtic = _TEcoArticulo.Consultar_Articulos_Por_Categorias(pSuc_Id)
+            LEcoArtic = _TEcoArticulo.Consultar_Articulos_Por_Categorias(pSuc_Id, {pCategoria})
         End If
 
         _Transaccion.Conexion.Close()
@@ -788,7 +788,7 @@ Public Class TEcommerce
             _TEcoArticulo.Col.Emp_Id = pEmp_Id
             _TEcoArticulo.Col.Articulo_Id = pArticulo_Id
 
-            lAticulos = _TEcoArticulo.Consultar_Articulos_Clientes_Tambien_Compraron(pSuc_Id)
+            lAticulos = _TEcoArticulo.Consultar_Articulos_Clientes_Tambien_Compraron(pSuc_Id, {pArticulo_Id})
         End If
 
         _Transaccion.Conexion.Close()
@@ -1846,13 +1846,13 @@ Public Class TEcommerce
     ''' <summary>
     ''' Quantity of the article in the member's cart. Returns 0 on a rejected key.
     ''' </summary>
-    Public Function Obtener_Cantidad_Detalle_Articulo_Carrito(ByVal pConexion As String, ByVal pSocio_Id As Long, pArticulo_Id As String) As Double
+    Public Function Obtener_Cantidad_Detalle_Articulo_Carrito(ByVal pConexion As String, ByVal pSocio_Id As Long, pArticulo_Id As String, ByVal pSuc_Id As Integer) As Double
         Dim cant As Double = 0
         If ValidarConexion(pConexion) Then
             Dim _TEcoCarritoDetalle As TEcoCarritoDetalle
             _TEcoCarritoDetalle = New TEcoCarritoDetalle(_Transaccion.Conexion)
             _TEcoCarritoDetalle.Col.Articulo = pArticulo_Id
-            cant = _TEcoCarritoDetalle.Obtener_Cantidad_Detalle_Articulo_Carrito(pSocio_Id)
+            cant = _TEcoCarritoDetalle.Obtener_Cantidad_Detalle_Articulo_Carrito(pSuc_Id, pSocio_Id)
 
         End If
         _Transaccion.Conexion.Close()
@@ -2984,9 +2984,9 @@ Public Class TEcommerce
             pOrdenExp.Ubicacion.Nivel2_Id = pEncabezado.Nivel2_Id
             pOrdenExp.Ubicacion.Nivel3_Id = pEncabezado.Nivel3_Id
             pOrdenExp.Ubicacion.Nivel4_Id = pEncabezado.Nivel4_Id
-            pOrdenExp.Ubicacion.Direccion = pEncabezado.Ubicacion_Observaciones
+            pOrdenExp.Ubicacion.Ubicacion_Observaciones = pEncabezado.Ubicacion_Observaciones
             pOrdenExp.Ubicacion.Zona_Id = pParamSuc.Zona_Id
-            pOrdenExp.Ubicacion.Direccion = pEncabezado.Ubicacion_Senas
+            pOrdenExp.Ubicacion.Ubicacion_Senas = pEncabezado.Ubicacion_Senas
             pOrdenExp.Ubicacion.Referencia = pEncabezado.Ubicacion_Barrio
             pOrdenExp.Ubicacion.Localidad = pEncabezado.Ubicacion_Localidad
             pOrdenExp.Ubicacion.NumLocalidad = pEncabezado.Ubicacion_Num_Localidad
@@ -3117,6 +3117,16 @@ Public Class TEcommerce
             Dim _EcoVenta As TEcoVenta = New TEcoVenta(_Transaccion.Conexion)
             _datos = _EcoVenta.Venta_Datos_Pago(pEmp_Id, pCC_Id, pOrden_Id)
 
+        End If
+        _Transaccion.Conexion.Close()
+        Return _datos
+    End Function
+    Public Function Obtener_Venta_Datos_Pago(ByVal pConexion As String, ByVal pVenta_Id As Long) As TRegEcoVentaPago
+        Dim _datos As TRegEcoVentaPago = Nothing
+
+        If ValidarConexion(pConexion) Then
+            Dim _EcoVenta As TEcoVenta = New TEcoVenta(_Transaccion.Conexion)
+            _datos = _EcoVenta.Obtener_Venta_Datos_Pago(pVenta_Id)
         End If
         _Transaccion.Conexion.Close()
         Return _datos
@@ -3553,6 +3563,26 @@ Public Class TEcommerce
         Dim _EcoNiv2 As New TEcoNivel2(_Transaccion.Conexion)
         If Not _EcoNiv2.Nivel2_InsertaLDCOM(pEmp_Id, pListaNivel2) Then
             [Error] = _EcoNiv2.MSG_Error
+        End If
+        _Transaccion.Conexion.Close()
+
+        Return [Error]
+    End Function
+    Public Function Nivel3_InsertaLDCOM(ByVal pEmp_Id As Integer, ByVal pListaNivel3 As List(Of TRegNivel3)) As String
+        Dim [Error] As String = ""
+        Dim _EcoNiv3 As New TEcoNivel3(_Transaccion.Conexion)
+        If Not _EcoNiv3.Nivel3_InsertaLDCOM(pEmp_Id, pListaNivel3) Then
+            [Error] = _EcoNiv3.MSG_Error
+        End If
+        _Transaccion.Conexion.Close()
+
+        Return [Error]
+    End Function
+    Public Function SubCategoriaArticulo_InsertaLDCOM(ByVal pEmp_Id As Integer, ByVal pListaSubCategoriaArt As List(Of TRegSubCategoriaArt)) As String
+        Dim [Error] As String = ""
+        Dim _EcoSubCat As New TEcoSubCategoriaArticulo(_Transaccion.Conexion)
+        If Not _EcoSubCat.SubCategoria_InsertaLDCOM(pEmp_Id, pListaSubCategoriaArt) Then
+            [Error] = _EcoSubCat.MSG_Error
         End If
         _Transaccion.Conexion.Close()
 

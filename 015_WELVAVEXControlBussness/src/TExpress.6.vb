@@ -380,7 +380,7 @@ Partial Public Class TExpress
     ''' </summary>
     Public Function Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados(pConexion As String, pEmpresa As Integer, pCallCenter As Integer, pOrden_Id As Long) As String
         Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados = String.Empty
-        Dim RgsOrden As TRegExp_Orden_Encabezado_Par
+        Dim RgsOrden As List(Of TRegExp_Orden_Encabezado_Par)
         Try
             If ValidarConexion(pConexion) Then
                 RgsOrden = New EXPRESS.TExp_Orden_Encabezado_Par(_Transaccion.Conexion).Verificar_Movimiento_Aplicado(pEmpresa, pCallCenter, pOrden_Id)
@@ -441,7 +441,7 @@ Partial Public Class TExpress
     ''' </summary>
     Public Function Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados_Sucursal(pConexion As String, pEmpresa As Integer, pCallCenter As Integer, pOrden_Id As Long, pSucursal As Integer) As String
         Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados_Sucursal = String.Empty
-        Dim RgsOrden As TRegExp_Orden_Encabezado_Par
+        Dim RgsOrden As List(Of TRegExp_Orden_Encabezado_Par)
         Try
             If ValidarConexion(pConexion) Then
                 RgsOrden = New EXPRESS.TExp_Orden_Encabezado_Par(_Transaccion.Conexion).Verificar_Movimiento_Aplicado_Sucursal(pEmpresa, pCallCenter, pOrden_Id, pSucursal)

@@ -178,7 +178,7 @@ Partial Public Class TExpress
                                     ' gives 0, so "4".
                                     Dim listaTemporal As IEnumerable(Of TRegMov_Inventario_Detalle) =
                                         From p In tif_inv.Lista_Movimiento_Orden_SubOrden_Detalle(pConexion, pEmpresa, pCallcenter, pOrden)
-                                        Where p.Cantidad_Solicitada = p.Cantidad_Recibida
+                                        Where p.Cantidad = p.Cantidad_Recibida
 
                                     Dim tmp_datos_orden As Integer = Convert.ToInt32(listaTemporal.Sum(Function(a) a.Cantidad_Recibida))
 

@@ -19,6 +19,57 @@ Imports WELVAVEX.InterfazCedi
 Partial Public Class TInterfazCedi
     Inherits TControlBusiness
 
+    Public Sub New()
+        MyBase.New(WELVAVEX.AccesoDatos.GalvoVel.LD)
+    End Sub
+
+    ''' <summary>
+    ''' An empty table of the given name with the columns of each type, in the order given.
+    ''' </summary>
+    Private Function GenerarTabla(pNombre As String, pEnteros As String(), pTextos As String(), pDecimales As String(), pFechas As String(), pLogicos As String()) As DataTable
+        Dim lTabla As New DataTable(pNombre)
+        For Each lColumnas As KeyValuePair(Of String(), Type) In {New KeyValuePair(Of String(), Type)(pEnteros, GetType(Integer)),
+                                                                  New KeyValuePair(Of String(), Type)(pTextos, GetType(String)),
+                                                                  New KeyValuePair(Of String(), Type)(pDecimales, GetType(Double)),
+                                                                  New KeyValuePair(Of String(), Type)(pFechas, GetType(DateTime)),
+                                                                  New KeyValuePair(Of String(), Type)(pLogicos, GetType(Boolean))}
+            For Each lNombre As String In lColumnas.Key
+                lTabla.Columns.Add(New DataColumn(lNombre, lColumnas.Value))
+            Next
+        Next
+        Return lTabla
+    End Function
+
+    ''' <summary>The "Encabezado" table part 025 TMovimiento.Insert reads.</summary>
+    Public Function GenerarTablaMovimientoEncabezado() As DataTable
+        Return GenerarTabla("Encabezado",
+                            {"Emp_Id", "Suc_Id", "Bodega_Id", "Mov_Id", "Tipo_Id", "Usuario_Id", "Suc_Destino", "Bodega_Destino", "Mov_Tipo_Ajuste", "Mov_Usuario_Aplica", "Mov_Usuario_Anula", "Mov_Usuario_Recibe"},
+                            {"Mov_Comentario", "Mov_Estado", "Mov_Origen"},
+                            {"Mov_Subtotal", "Mov_Total", "Mov_Precio_Total"},
+                            {"Mov_Fecha", "Mov_Fecha_Aplicado", "Mov_Fecha_Anulado", "Mov_Fecha_Despachado", "Mov_Fecha_Impreso", "Mov_Fecha_Ingreso", "Mov_Fecha_Recibido"},
+                            {"Mov_Utilizado", "Mov_Interbodega", "Mov_Aplicar_Consignacion", "Mov_Calc_Costo_Promedio"})
+    End Function
+
+    ''' <summary>The "Detalle" table part 025 TMovimiento.Insert reads.</summary>
+    Public Function GenerarTablaMovimientoDetalle() As DataTable
+        Return GenerarTabla("Detalle",
+                            {"Emp_Id", "Suc_Id", "Bodega_Id", "Mov_Id", "Detalle_Id", "Detalle_Bulto"},
+                            {"Articulo_Id", "Articulo_Codigo_Principal", "Articulo_Nombre", "Detalle_Estado"},
+                            {"Detalle_Cantidad", "Detalle_Cantidad_Consignacion", "Detalle_Cantidad_Firme", "Detalle_Cantidad_Rec", "Detalle_Exceso", "Detalle_Costo_Unitario", "Detalle_Costo_Unitario_Ant", "Detalle_Costo_Bruto_Unitario", "Detalle_Costo_Bruto_Anterior", "Detalle_Precio_Unitario", "Detalle_SubTotal"},
+                            {"Detalle_Fecha"},
+                            {"Articulo_Decimales"})
+    End Function
+
+    ''' <summary>The "Encabezado" table part 025 TOrdenLocal.Insert reads, beside GenerarTablaOrdenDetalle.</summary>
+    Public Function GenerarTablaOrdenEncabezado() As DataTable
+        Return GenerarTabla("Encabezado",
+                            {"Emp_Id", "Suc_Id", "Bodega_Id", "Orden_Id", "Prov_Id", "Agencia_Id", "Orden_Usuario_Crea", "Orden_Usuario_Aplica", "Orden_Usuario_Anula", "Orden_Numero_Compra_Dirigida", "Orden_Tipo_Transito", "Orden_Dias_Descuento_Financiero"},
+                            {"Orden_Observacion", "Orden_Estado", "Orden_Estado_Interfaz"},
+                            {"Orden_Descuento_Global", "Orden_Costo_Bruto", "Orden_Descuento", "Orden_Impuesto", "Orden_Gasto", "Orden_Bonificacion_Monto", "Orden_Costo_Neto", "Orden_Descuento_Financiero"},
+                            {"Orden_Fecha_Crea", "Orden_Fecha_Aplica", "Orden_Fecha_Anula", "Orden_Fecha_Entrada_Estimada"},
+                            {"Orden_Consignacion", "Prov_distribuye"})
+    End Function
+
     ''' <summary>
     ''' Builds an empty "Detalle" table with no rows; callers fill it by these exact column
     ''' names and types.

@@ -341,7 +341,7 @@ Public Class TPlanLealtad
 		Dim Resp As String = ""
 		Dim Param As New TGeneral(_Transaccion.Conexion)
 
-		Resp = Param.HTML_Correo_Registro(pTipoEmail, pSocio_id, pMensaje, pAsunto)
+		Resp = Param.HTML_Correo_Registro(pTipoEmail, pMensaje, pAsunto)
 
 		_Transaccion.Conexion.Close()
 

@@ -161,6 +161,110 @@ Partial Public Class TDashboardData
       End Try
    End Function
 
+   ''' <summary>
+   ''' Surplus rows of DSB_Excedente for one company and period, kept only for the branches linked to
+   ''' the given role and user; same flow and outcomes as Lista_Lealtad.
+   ''' </summary>
+   Public Function Lista_Excedentes(ByRef listaRetorno As List(Of TRegExcedenteDashboard), pPeriodo As String, pEmp_Id As Integer, pRol_Id As Integer, pUsuario_Id As Integer) As Boolean
+      Try
+         Dim listasuc As List(Of Integer) = Sucursales_Usuario(pRol_Id, pUsuario_Id)
+
+         Dim Exec1 As New TQuery(_Transaccion.Conexion)
+         With Exec1
+            For Each vCampo As String In {"Emp_Id", "Suc_Id", "Excedente_Periodo", "Excedente_Fecha", "Suc_Nombre", "Suc_Direccion", "Tipo_Sucursal_Id", "Tipo_Sucursal_Nombre", "Zona_Id", "Zona_Nombre", "Nivel1_Nombre", "Nivel2_Nombre", "Nivel3_Nombre", "Excedente_Monto", "Excedente_Cantidad", "Excedente_Fecha_Generacion"}
+               .Selected(New TField("A", vCampo))
+            Next
+            .From(New TFrom("DSB_Excedente", "A", True))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(pEmp_Id))
+            .Where(New TField("A", "Excedente_Periodo"), OperadoresFiltros.In, New TValue(pPeriodo))
+            If .Open Then
+               listaRetorno = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0)
+                               Select New TRegExcedenteDashboard With {
+                                                   .Emp_Id = A("Emp_id"),
+                                                   .Suc_Id = A("Suc_Id"),
+                                                   .Periodo = A("Excedente_Periodo"),
+                                                   .Fecha = A("Excedente_Fecha"),
+                                                   .Suc_Nombre = A("Suc_Nombre"),
+                                                   .Suc_Direccion = A("Suc_Direccion"),
+                                                   .Tipo_Sucursal_Id = A("Tipo_Sucursal_Id"),
+                                                   .Tipo_Sucursal_Nombre = A("Tipo_Sucursal_Nombre"),
+                                                   .Zona_Id = A("Zona_Id"),
+                                                   .Zona_Nombre = A("Zona_Nombre"),
+                                                   .Nivel1_Nombre = A("Nivel1_Nombre"),
+                                                   .Nivel2_Nombre = A("Nivel2_Nombre"),
+                                                   .Nivel3_Nombre = A("Nivel3_Nombre"),
+                                                   .Monto = A("Excedente_Monto"),
+                                                   .Cantidad = A("Excedente_Cantidad"),
+                                                   .FechaGeneracion = A("Excedente_Fecha_Generacion")}).ToList()
+               Return True
+            End If
+         End With
+
+         Return False
+      Catch ex As Exception
+         Save_Msg(Me, ex.Message, ex.Source)
+         _MsgError = ex.Message
+         Return False
+      End Try
+   End Function
+
+   ''' <summary>
+   ''' Latest Excedente_Fecha_Generacion among the user's branches, 1900-01-01 when none; as
+   ''' Consulta_Fecha_Lealtad.
+   ''' </summary>
+   Public Function Consulta_Fecha_Excedente(pEmp_Id As Integer, pRol_Id As Integer, pUsuario_Id As Integer) As Date
+      Dim Fec_Corte As Date = "1900-01-01"
+      Try
+         Dim listasuc As List(Of Integer) = Sucursales_Usuario(pRol_Id, pUsuario_Id)
+
+         Dim Exec1 As New TQuery(_Transaccion.Conexion)
+         With Exec1
+            .Selected(New TField("A", "Excedente_Fecha_Generacion"))
+            .Selected(New TField("A", "Emp_Id"))
+            .Selected(New TField("A", "Suc_Id"))
+            .From(New TFrom("DSB_Excedente", "A", True))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(pEmp_Id))
+            If .Open AndAlso .Data.Rows.Count >= 1 Then
+               Fec_Corte = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0) Select CDate(A("Excedente_Fecha_Generacion"))).Max
+            End If
+         End With
+
+         Return Fec_Corte
+
+      Catch ex As Exception
+         Save_Msg(Me, ex.Message, ex.Source)
+         _MsgError = ex.Message
+         Return Fec_Corte
+      End Try
+   End Function
+
+   ''' <summary>
+   ''' Daily sales of one company and period for the branches linked to the role and user, through
+   ''' getListVentaDiaria.
+   ''' </summary>
+   Public Function Lista_VentaDiarias(ByRef listaRetorno As List(Of TRegVentaDiariaDashboard), pPeriodo As String, pEmp_Id As Integer, pRol_Id As Integer, pUsuario_Id As Integer) As Boolean
+      Try
+         listaRetorno = getListVentaDiaria(pEmp_Id, pPeriodo, Sucursales_Usuario(pRol_Id, pUsuario_Id))
+         Return True
+      Catch ex As Exception
+         Save_Msg(Me, ex.Message, ex.Source)
+         _MsgError = ex.Message
+         Return False
+      End Try
+   End Function
+
+   ''' <summary>
+   ''' Branches linked to the role and user (a null suc_id counts as 0); empty when the lookup fails.
+   ''' </summary>
+   Private Function Sucursales_Usuario(pRol_Id As Integer, pUsuario_Id As Integer) As List(Of Integer)
+      Dim User As New TSegUsuario((New TTransaction(GalvoVel.Seguridad.ToString, "")).Conexion)
+      If User.Obtener_Localizacion(pRol_Id, pUsuario_Id) Then
+         Return (From a In User.Data.Tables("Asociadas").Rows
+                 Select CInt(IIf(IsDBNull(a("suc_id")), 0, a("suc_id")))).ToList
+      End If
+      Return New List(Of Integer)
+   End Function
+
    Protected Overrides Sub Record_Load()
       _Cols.Initialize()
       ' Reads only the first row of the first table, so a load must return at least one row.

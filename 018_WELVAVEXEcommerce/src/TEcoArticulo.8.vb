@@ -114,7 +114,7 @@ Partial Public Class TEcoArticulo
    ''' Returns Nothing, not an empty list, when no rows match, the query fails to open or an
    ''' exception is raised. Emp_Id comes from _Cols, so it must be set before the call.
    ''' </summary>
-   Public Function Consultar_Articulos_Nuevos(ByVal pSuc_Id As Integer, pDepartamentoId As Integer, ByVal pCategoriaId As Integer, ByVal pSubcategoriaId As Integer) As List(Of TRegEcoArticulo)
+   Public Function Consultar_Articulos_Nuevos(ByVal pSuc_Id As Integer, Optional pDepartamentoId As Integer = 0, Optional ByVal pCategoriaId As Integer = 0, Optional ByVal pSubcategoriaId As Integer = 0) As List(Of TRegEcoArticulo)
         Try
             Dim pLista_retorno As New List(Of TRegEcoArticulo)
 

@@ -11,7 +11,7 @@ Partial Public Class TEcoArticulo
     ''' Returns Nothing, not an empty list, when the parameter is missing, zero or unreadable,
     ''' or when no article qualifies. _Cols.Emp_Id must be set before the call.
     ''' </summary>
-    Public Function Consultar_Articulos_TopVentas(ByVal pSuc_Id As Integer, ByVal pDepartamentoId As Integer, ByVal pCategoriaId As Integer, ByVal pSubcategoriaId As Integer) As List(Of TRegEcoArticulo)
+    Public Function Consultar_Articulos_TopVentas(ByVal pSuc_Id As Integer, Optional ByVal pDepartamentoId As Integer = 0, Optional ByVal pCategoriaId As Integer = 0, Optional ByVal pSubcategoriaId As Integer = 0) As List(Of TRegEcoArticulo)
         Try
             Dim vCant As Integer
             Dim vQry As TQuery

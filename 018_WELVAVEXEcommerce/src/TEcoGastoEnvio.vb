@@ -327,6 +327,29 @@ Public Class TEcoGastoEnvio
         End Try
     End Function
     ''' <summary>
+    ''' Shipping costs assigned to any location under the given first two levels, one per Gasto_Id.
+    ''' </summary>
+    Public Function Consultar_Gastos_Por_Niveles(ByVal pEmp_Id As Integer, ByVal pNivelUno As Integer, ByVal pNivelDos As Integer) As List(Of TRegEcoGastoEnvio)
+        Dim Tabla As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Eco_Gasto_Envio", "B", True)
+        Tabla.Where(New AccesoDatos.TField("A", "Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+        Tabla.Where(New AccesoDatos.TField("A", "Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
+        Tabla.Where(New AccesoDatos.TField("A", "Gasto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Gasto_Id"))
+        Dim Sql As New AccesoDatos.TQuery(_Transaccion.Conexion)
+        Sql.Selected(New AccesoDatos.TField("B", "Gasto_Id"))
+        Sql.Selected(New AccesoDatos.TField("B", "Gasto_Nombre"))
+        Sql.From(New AccesoDatos.TFrom("Eco_Gasto_Envio_X_Nivel", "A", True))
+        Sql.From(Tabla)
+        Sql.Where(New AccesoDatos.TField("A", "Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pEmp_Id))
+        Sql.Where(New AccesoDatos.TField("A", "Nivel1_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pNivelUno))
+        Sql.Where(New AccesoDatos.TField("A", "Nivel2_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pNivelDos))
+        If Not Sql.Open Then
+            _MsgError = Sql.MSG_Error
+            Return Nothing
+        End If
+        Return (From R As DataRow In Sql.Data.Rows Group By Id = R("Gasto_Id") Into G = Group
+                Select New TRegEcoGastoEnvio With {.Gasto_Id = Id, .Nombre = G.First()("Gasto_Nombre")}).ToList
+    End Function
+    ''' <summary>
     ''' Company and branch come from _Cols, so Col must be set before calling. True means at least
     ''' one level row exists for this exact location under a branch with Suc_Activo = 1.
     ''' </summary>

@@ -43,6 +43,8 @@ Public Class TEcoParametro
     Private Const Valor_Boolean_False As String = "NO"
     Private Const pg_FormasDe_Pago As String = "FormasDe_Pago"
     Private Const pg_Call_Center As String = "Call_Center"
+    Private Const pg_Cliente_Id As String = "Cliente_Id"
+    Private Const pg_Zona_Id As String = "Zona_Id"
     Private Const pg_Autorizador_Tarjeta As String = "Autorizador_Tarjeta"
     Private Const pg_URL_Site_Portal_Ecommerce As String = "URL_Site_Portal_Ecommerce"
     Private Const pg_Logo_Sucursal_Imagen As String = "Logo_Sucursal_Imagen"
@@ -126,7 +128,7 @@ Public Class TEcoParametro
 
             If _select.Open Then
                 _Param.Emp_id = pEmp_id
-                _Param.Emp_id = pSuc_id
+                _Param.Suc_Id = pSuc_id
                 Load(_select.Data)
                 Return True
             Else
@@ -560,6 +562,43 @@ Public Class TEcoParametro
         End Try
     End Function
     ''' <summary>
+    ''' Every setting of the company and branch, as Load reads them. Nothing on failure.
+    ''' </summary>
+    Public Function Consultar_Param_Suc_Bod(ByVal pEmp_Id As Integer, pSuc_Id As Integer) As TRegEcoParametro
+        If Load(pEmp_Id, pSuc_Id) Then Return _Param
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Reads the Call_Center and Cliente_Id settings. Nothing when no row matches or on failure.
+    ''' </summary>
+    Public Function Consultar_Param_Cliente_CallCenter(ByVal pEmp_Id As Integer, pSuc_Id As Integer) As TRegEcoParametro
+        Try
+            Dim tReg As TRegEcoParametro = Nothing
+            Dim _select As New TQuery(_Transaccion.Conexion)
+            _select.Selected(New TField("Eco_Parametro_Nombre"))
+            _select.Selected(New TField("Eco_Parametro_Valor"))
+            _select.From(New TFrom("Eco_Parametro", True))
+            _select.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _select.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _select.WhereOR(New TField("Eco_Parametro_Nombre"), OperadoresFiltros.Igual, New TValue(pg_Call_Center))
+            _select.WhereOR(New TField("Eco_Parametro_Nombre"), OperadoresFiltros.Igual, New TValue(pg_Cliente_Id))
+            If _select.Open AndAlso _select.RowCount > 0 Then
+                tReg = New TRegEcoParametro
+                For Each _row As DataRow In _select.Data.Rows
+                    If _row.Item("Eco_Parametro_Nombre") = pg_Call_Center Then tReg.Call_Center = _row.Item("Eco_Parametro_Valor")
+                    If _row.Item("Eco_Parametro_Nombre") = pg_Cliente_Id Then tReg.Cliente_Id = _row.Item("Eco_Parametro_Valor")
+                Next
+            End If
+            Return tReg
+        Catch ex As Exception
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Reads only the FormasDe_Pago setting. It returns Nothing when no row matches or on failure.
     ''' </summary>
     Public Function Consultar_Param_Formas_Pago(ByVal pEmp_Id As Integer, pSuc_Id As Integer) As TRegEcoParametro
@@ -688,6 +727,8 @@ Public Class TEcoParametro
                     Case pg_PoliticasFAQ_Imagen : _Param.PoliticasFAQ_Imagen = _row.Item("Eco_Parametro_Valor")
                     Case pg_FormasDe_Pago : _Param.FormasDe_Pago = _row.Item("Eco_Parametro_Valor")
                     Case pg_Call_Center : _Param.Call_Center = _row.Item("Eco_Parametro_Valor")
+                    Case pg_Cliente_Id : _Param.Cliente_Id = _row.Item("Eco_Parametro_Valor")
+                    Case pg_Zona_Id : _Param.Zona_Id = _row.Item("Eco_Parametro_Valor")
                     Case pg_Autorizador_Tarjeta : _Param.Autorizador_Tarjeta = _row.Item("Eco_Parametro_Valor")
                     Case pg_URL_Site_Portal_Ecommerce : _Param.URL_Site_Portal_Ecommerce = _row.Item("Eco_Parametro_Valor")
                     Case pg_Logo_Sucursal_Imagen : _Param.Logo_Sucursal_Imagen = _row.Item("Eco_Parametro_Valor")

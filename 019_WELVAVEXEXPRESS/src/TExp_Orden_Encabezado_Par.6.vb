@@ -7,9 +7,9 @@ Partial Public Class TExp_Orden_Encabezado_Par
     ''' <summary>
     ''' Returns one entry per sub-order detail row of the orders in _Cols.Orden_Id. It returns
     ''' Nothing when no rows match or on any failure, never an empty list, so callers must test for
-    ''' Nothing and read _MsgError.
+    ''' Nothing and read _MsgError. pSufijo "" reads the non-paired tables (TExp_Orden_Encabezado).
     ''' </summary>
-    Public Function Listar_Ordenes_A_Pantalla() As List(Of WELVAVEX.AccesoTablas.TRegExpOrdenes_A_Pantalla)
+    Public Function Listar_Ordenes_A_Pantalla(Optional ByVal pSufijo As String = "_Par") As List(Of WELVAVEX.AccesoTablas.TRegExpOrdenes_A_Pantalla)
 
         Listar_Ordenes_A_Pantalla = Nothing
 
@@ -24,14 +24,14 @@ Partial Public Class TExp_Orden_Encabezado_Par
             Dim JoinImagenes As TJoin
             Dim JoinZona As TJoin
 
-            JoinSubordeEncabe = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Encabezado_Par", "E", True)
+            JoinSubordeEncabe = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Encabezado" & pSufijo, "E", True)
 
             JoinSubordeEncabe.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.igual, New TField("E", "Emp_Id"))
             JoinSubordeEncabe.Where(New TField("OE", "CC_ID"), OperadoresFiltros.igual, New TField("E", "CC_ID"))
             JoinSubordeEncabe.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.igual, New TField("E", "Orden_Id"))
 
 
-            JoinsubordenDeta = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Detalle_Par", "D", True)
+            JoinsubordenDeta = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Detalle" & pSufijo, "D", True)
 
             JoinsubordenDeta.Where(New TField("E", "Emp_Id"), OperadoresFiltros.igual, New TField("D", "Emp_Id"))
             JoinsubordenDeta.Where(New TField("E", "CC_ID"), OperadoresFiltros.igual, New TField("D", "CC_ID"))
@@ -112,7 +112,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
             ord.Selected(New TField("Z", "Zona_Descripcion"))
 
-            ord.From(New TFrom("Exp_Orden_Encabezado_Par", "OE", True))
+            ord.From(New TFrom("Exp_Orden_Encabezado" & pSufijo, "OE", True))
             ord.From(JoinSubordeEncabe)
             ord.From(JoinsubordenDeta)
             ord.From(JoinEmpresa)

@@ -342,7 +342,7 @@ Public Class TCediInterfazColaEnvio
                 .Where(New TField("C", "Cola_Intentos_Envio"), OperadoresFiltros.MenorQue, New TValue(_CantidadIntentos))
                 ' The filter keeps only the Interfaz_Cedi_Tipo parameter row, giving one joined
                 ' row per queued entry when the branch defines it once.
-                .Where(New TField("P", "Parametro_Nombre"), OperadoresFiltros.In, New TConjunto("Interfaz_Cedi_Tipo"))
+                .Where(New TField("P", "Parametro_Nombre"), OperadoresFiltros.In, New TConjuntoString("Interfaz_Cedi_Tipo"))
             End With
             ' Returns True even when no rows match, leaving an empty table in _Data. Unlike List,
             ' _Eof is set to False in that case.
