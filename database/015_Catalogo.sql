@@ -176,6 +176,9 @@ CREATE TABLE SubDocumento (
     Emp_Id int NOT NULL,
     SubDoc_Id int NOT NULL,
     SubDoc_Nombre varchar(100) NULL,
+    Doc_Id int NULL,
+    SubDoc_Tipo_Consecutivo varchar(10) NULL,
+    SubDoc_EsFacturaElectronica bit NULL,
     PRIMARY KEY (Emp_Id, SubDoc_Id)
 )
 GO
@@ -213,5 +216,43 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Activo bit NULL,
     AxB_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
+)
+GO
+CREATE TABLE Incidencia_Empleado (
+    Emp_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Empleado_Id int NOT NULL,
+    Inc_id int NOT NULL,
+    Usuario_Identificador varchar(50) NULL,
+    Inc_Estado int NULL,
+    Inc_Fecha_Ingreso datetime NULL,
+    Usuario_id int NULL,
+    Inc_Fecha_Salida datetime NULL,
+    Inc_Tipo_Validacion int NULL,
+    Inc_Param_Validacion int NULL,
+    Inc_Param_Modulo int NULL,
+    Inc_Tipo_Validacion_Salida int NULL,
+    Inc_Param_Validacion_Salida int NULL,
+    Inc_Param_Modulo_Salida int NULL,
+    Inc_Caja int NULL,
+    Inc_Modulo int NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Empleado_Id, Inc_id)
+)
+GO
+CREATE TABLE FE_Identificacion_Tributaria (
+    Identificacion_Id varchar(50) NOT NULL PRIMARY KEY,
+    Identificacion_Formato int NULL,
+    Identificacion_Nombre varchar(255) NULL,
+    Identificacion_Telefono varchar(50) NULL,
+    Identificacion_EMail varchar(255) NULL,
+    Identificacion_EMail_CC varchar(255) NULL,
+    Identificacion_Direccion varchar(255) NULL,
+    Identificacion_Actividad varchar(50) NULL,
+    Identificacion_Fec_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE SubDocumento_Tipo_Consecutivo (
+    SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
+    SubDoc_Tipo_Es_Sucursal_FE bit NULL
 )
 GO

@@ -35,3 +35,163 @@ CREATE TABLE PV_Preventa_Encabezado (
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Preventa_Id)
 )
 GO
+-- Presale monitor (020 TPreventa.Listar_Monitor): the header columns the monitor lists.
+ALTER TABLE PV_Preventa_Encabezado ADD Cliente_Id int NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Preventa_Cliente varchar(255) NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Vendedor_Id int NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Usuario_Id int NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Preventa_Fecha datetime NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Preventa_Articulos float NULL
+GO
+ALTER TABLE PV_Preventa_Encabezado ADD Preventa_Total float NULL
+GO
+-- Card payments (011 TsckTarjeta_Autorizada, 020 TFactura.Obtiene_FormasPago_Tarjeta): Detalle_Id is
+-- the next number of the invoice's rows.
+CREATE TABLE sckTarjeta_Autorizada (
+    Entidad varchar(50) NOT NULL,
+    Emp_Id int NOT NULL,
+    TipoDoc_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Caja_id int NOT NULL,
+    Factura_id bigint NOT NULL,
+    Detalle_Id int NOT NULL,
+    Trans_id varchar(10) NULL,
+    Tarjeta varchar(50) NULL,
+    Fecha_expira varchar(10) NULL,
+    Nombre varchar(255) NULL,
+    Fecha datetime NULL,
+    Total float NULL,
+    Referencia varchar(100) NULL,
+    Autorizacion varchar(100) NULL,
+    Estado varchar(10) NULL,
+    Tarjeta_id int NULL,
+    Cierre_id bigint NULL,
+    Facturado bit NULL,
+    Usuario_Autoriza int NULL,
+    Invoice varchar(100) NULL,
+    Autorizador_Id int NULL,
+    Operacion_Id int NULL,
+    Guid varchar(100) NULL,
+    Codigo_Respuesta varchar(100) NULL,
+    Error_Respuesta varchar(max) NULL,
+    Transaccion varchar(100) NULL,
+    Tags varchar(max) NULL,
+    Caja_Terminal varchar(100) NULL,
+    Impuesto_Venta float NULL,
+    Impuesto_Descuento float NULL,
+    MerchantID varchar(100) NULL,
+    NumeroMerchantID varchar(100) NULL,
+    Sincronizar bit NULL,
+    Modo_Entrada varchar(50) NULL,
+    PRIMARY KEY (Entidad, Emp_Id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
+)
+GO
+-- Lines still to be delivered (020 TFactura: delivery vouchers and home delivery).
+CREATE TABLE Factura_Detalle_Pendiente_Entrega (
+    Emp_id int NOT NULL,
+    TipoDoc_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Caja_id int NOT NULL,
+    Factura_id bigint NOT NULL,
+    Detalle_Id int NOT NULL,
+    Articulo_Id varchar(50) NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Entregado float NULL,
+    Detalle_Domicilio bit NULL,
+    PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
+)
+GO
+-- Layaways (020 TApartado, TApartadoEncabezado): the layaway header as the invoice header is
+-- written, and the layaway balance.
+CREATE TABLE Apartado_Encabezado (
+    Emp_Id int NOT NULL,
+    TipoDoc_id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Caja_Id int NOT NULL,
+    Factura_Id bigint NOT NULL,
+    Tipo_Id int NULL,
+    SubDoc_id int NULL,
+    Bodega_Id int NULL,
+    Cliente_Id int NULL,
+    Factura_Cliente varchar(255) NULL,
+    Operacion_id int NULL,
+    Cierre_id bigint NULL,
+    Usuario_Id int NULL,
+    Factura_Usuario varchar(255) NULL,
+    Vendedor_Id int NULL,
+    Factura_Vendedor varchar(255) NULL,
+    Factura_Fecha datetime NULL,
+    Factura_Articulos float NULL,
+    Factura_Puntos float NULL,
+    Factura_Costo float NULL,
+    Factura_Costo_Dolar float NULL,
+    Factura_Exento float NULL,
+    Factura_Exento_Bruto float NULL,
+    Factura_Gravado float NULL,
+    Factura_Gravado_Bruto float NULL,
+    Factura_Subtotal float NULL,
+    Factura_Descuento float NULL,
+    Factura_Descuento_Gravado float NULL,
+    Factura_Descuento_Exento float NULL,
+    Factura_Impuesto float NULL,
+    Factura_Gasto float NULL,
+    Factura_Total_Sin_Redondeo float NULL,
+    Factura_Total float NULL,
+    Factura_Saldo float NULL,
+    Factura_Porc_Desc_Global float NULL,
+    Factura_AcumMonedero float NULL,
+    MonederoTarj_id varchar(50) NULL,
+    Factura_OnLine bit NULL,
+    Factura_FP_Efectivo float NULL,
+    Factura_FP_Tarjeta float NULL,
+    Factura_FP_Cheque float NULL,
+    Factura_FP_Monedero float NULL,
+    Factura_FP_NotaCredito float NULL,
+    Factura_FP_Cupon float NULL,
+    Factura_FP_Puntos float NULL,
+    Factura_Origen varchar(50) NULL,
+    Factura_Cedi bit NULL,
+    PreFactura_id bigint NULL,
+    CF_Tarjeta_Id varchar(50) NULL,
+    Factura_Nota_Encabezado varchar(max) NULL,
+    Factura_Nota_Pie varchar(max) NULL,
+    Factura_Unidad_Simbolo varchar(20) NULL,
+    Factura_Numero varchar(100) NULL,
+    Serie_id varchar(50) NULL,
+    Resolucion_id varchar(50) NULL,
+    Resolucion_Fecha datetime NULL,
+    Resolucion_Doc_Inicio varchar(50) NULL,
+    Resolucion_Doc_Final varchar(50) NULL,
+    Resolucion_Tipo_Comprobante_FE varchar(50) NULL,
+    Identificacion_Id varchar(50) NULL,
+    Identificacion_Nombre varchar(255) NULL,
+    Identificacion_Direccion varchar(max) NULL,
+    Factura_Estado int NULL,
+    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
+)
+GO
+CREATE TABLE Apartado (
+    Emp_Id int NOT NULL,
+    TipoDoc_id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Caja_Id int NOT NULL,
+    Factura_Id bigint NOT NULL,
+    Cliente_Id int NULL,
+    Apdo_Fecha datetime NULL,
+    Apdo_Vencimiento datetime NULL,
+    Apdo_Estado varchar(10) NULL,
+    Apdo_Total float NULL,
+    Apdo_Saldo float NULL,
+    Apdo_Cancelado float NULL,
+    Apdo_Impreso bit NULL,
+    Apdo_Factura_Id bigint NULL,
+    Apdo_Factura_Caja int NULL,
+    Apdo_Factura_Fecha datetime NULL,
+    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
+)
+GO

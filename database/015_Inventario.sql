@@ -86,3 +86,96 @@ CREATE TABLE Pedido_Encabezado (
     PRIMARY KEY (Emp_Id, Suc_Id, Pedido_Id)
 )
 GO
+-- Stock of an article by branch and warehouse (025 TAXBXS.ListKey) reads these besides the catalog's columns.
+ALTER TABLE Articulo ADD Articulo_Aplica_Lote bit NULL
+GO
+ALTER TABLE Articulo ADD Articulo_Vence bit NULL
+GO
+ALTER TABLE Articulo ADD Articulo_Dias_Vence int NULL
+GO
+ALTER TABLE Articulo_x_Sucursal ADD AxS_Activo bit NULL
+GO
+-- INV_Conteo_Encabezado: physical counts per branch, warehouse and type (025 TConteoProducto).
+CREATE TABLE INV_Conteo_Encabezado (
+    Emp_id int NOT NULL, Suc_id int NOT NULL, Bodega_id int NOT NULL, Conteo_Tipo int NOT NULL, Conteo_id int NOT NULL,
+    Conteo_Fecha_Inicio datetime NULL, Conteo_Fecha datetime NULL, Conteo_Estado varchar(10) NULL, Conteo_Fecha_Aplica datetime NULL,
+    Conteo_Usuario_Aplica int NULL, Mov_Id_Entrada int NULL, Mov_Id_Salida int NULL, Conteo_Tipo_TF int NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Bodega_id, Conteo_Tipo, Conteo_id)
+)
+GO
+-- Inv_Compra_Dirigida_Encabezado: directed purchases (025 TCompraDirigida).
+CREATE TABLE Inv_Compra_Dirigida_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, CDirigida_Id bigint NOT NULL, Bodega_Id int NULL, Prov_Id int NULL, Agencia_Id int NULL,
+    CDirigida_Descuento_Global float NULL, CDirigida_Observacion varchar(500) NULL, CDirigida_Costo_Bruto float NULL,
+    CDirigida_Descuento float NULL, CDirigida_Impuesto float NULL, CDirigida_Gasto float NULL, CDirigida_Bonificacion_Monto float NULL,
+    CDirigida_Estado varchar(10) NULL, CDirigida_Fecha_Crea datetime NULL, CDirigida_Usuario_Crea int NULL,
+    CDirigida_Fecha_Anula datetime NULL, CDirigida_Usuario_Anula int NULL, CDirigida_Fecha_Aplica datetime NULL,
+    CDirigida_Usuario_Aplica int NULL, CDirigida_Fecha_Entrada_Estimada datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, CDirigida_Id)
+)
+GO
+-- Boleta_Local_Encabezado(_Hist): local goods receipts and their history (025 TBoletaLocal).
+CREATE TABLE Boleta_Local_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Bodega_Id int NOT NULL, Boleta_Id int NOT NULL, Orden_Id int NULL, Prov_Id int NULL,
+    Agencia_Id int NULL, Usuario_Id int NULL, Boleta_Fecha datetime NULL, Boleta_Subtotal float NULL, Boleta_Descuento float NULL,
+    Boleta_Impuesto float NULL, Boleta_Gasto float NULL, Boleta_Total float NULL, Boleta_Bonificacion_Monto float NULL,
+    Boleta_Estado varchar(10) NULL, Boleta_Fecha_Aplica datetime NULL, Boleta_Usuario_Aplica int NULL, Boleta_Fecha_Calculo datetime NULL,
+    Boleta_Usuario_Calculo int NULL, Boleta_Subtotal_Dolar float NULL, Prov_Distribuye bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id)
+)
+GO
+CREATE TABLE Boleta_Local_Encabezado_Hist (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Bodega_Id int NOT NULL, Boleta_Id int NOT NULL, Orden_Id int NULL, Prov_Id int NULL,
+    Agencia_Id int NULL, Usuario_Id int NULL, Boleta_Fecha datetime NULL, Boleta_Subtotal float NULL, Boleta_Descuento float NULL,
+    Boleta_Impuesto float NULL, Boleta_Gasto float NULL, Boleta_Total float NULL, Boleta_Bonificacion_Monto float NULL,
+    Boleta_Estado varchar(10) NULL, Boleta_Fecha_Aplica datetime NULL, Boleta_Usuario_Aplica int NULL, Boleta_Fecha_Calculo datetime NULL,
+    Boleta_Usuario_Calculo int NULL, Boleta_Subtotal_Dolar float NULL, Prov_Distribuye bit NULL
+)
+GO
+-- Proveedor: the suppliers (011 TProveedor); purchase orders join it for the supplier's name.
+CREATE TABLE Proveedor (
+    Emp_Id int NOT NULL, Prov_Id int NOT NULL, Categoria_Id int NULL, SubCategoria_Id int NULL, Moneda_Id int NULL, Pais_Id int NULL,
+    Prov_Nombre varchar(255) NULL, Prov_Cedula varchar(50) NULL, Prov_Direccion varchar(500) NULL, Prov_Email varchar(255) NULL,
+    Prov_Fax varchar(50) NULL, Prov_Telefono varchar(50) NULL, Prov_URL varchar(255) NULL, Prov_Razon_Social varchar(255) NULL,
+    Prov_Extranjero bit NULL, Prov_Fec_Actualizacion datetime NULL, Prov_Corporativo bit NULL, Prov_GLN varchar(50) NULL, Cadena_Id int NULL,
+    Prov_distribuye bit NULL, Prov_descuento_financiero float NULL, Prov_dias_reposicion int NULL, Codigo_Interfaz varchar(50) NULL,
+    Proveedor_Activo bit NULL, Prov_Clasificacion_Id int NULL, Prov_Tipo_Compra int NULL, Prov_Dias_Vencimiento_Compra int NULL,
+    Prov_Custom1 varchar(255) NULL, Prov_Custom2 varchar(255) NULL, Prov_Custom3 varchar(255) NULL, Prov_Custom4 varchar(255) NULL,
+    Prov_Custom5 varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Prov_Id)
+)
+GO
+-- Orden_Local_Encabezado: local purchase orders (025 TOrdenLocal).
+CREATE TABLE Orden_Local_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Orden_Id bigint NOT NULL, Bodega_Id int NULL, Prov_Id int NULL, Agencia_Id int NULL,
+    Orden_Descuento_Global float NULL, Orden_Observacion varchar(500) NULL, Orden_Costo_Bruto float NULL, Orden_Descuento float NULL,
+    Orden_ProntoPago float NULL, Orden_Impuesto float NULL, Orden_Gasto float NULL, Orden_Bonificacion_Monto float NULL,
+    Orden_Tipo_Transito varchar(10) NULL, Orden_Costo_Neto float NULL, Orden_Estado varchar(10) NULL, Orden_Consignacion bit NULL,
+    Orden_Fecha_Crea datetime NULL, Orden_Usuario_Crea int NULL, Orden_Fecha_Aplica datetime NULL, Orden_Usuario_Aplica int NULL,
+    Orden_Fecha_Anula datetime NULL, Orden_Usuario_Anula int NULL, Prov_distribuye bit NULL, Orden_Fecha_Entrada_Estimada datetime NULL,
+    Orden_Descuento_Financiero float NULL, Orden_Dias_Descuento_Financiero int NULL, Orden_Contador int NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)
+)
+GO
+-- Bodega: the warehouses of a branch (011 TBodega); foreign purchase orders join it for the warehouse's name.
+CREATE TABLE Bodega (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Bodega_Id int NOT NULL, Bodega_Nombre varchar(255) NULL, Bodega_Email varchar(255) NULL,
+    Bodega_Responsable varchar(255) NULL, Bodega_Default_Apartado bit NULL, Bodega_Default_Facturacion bit NULL,
+    Bodega_Existencia_Disponible bit NULL, Bodega_Conversion_Automatica_Hijos_Padres bit NULL, Bodega_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id)
+)
+GO
+-- Orden_Exterior_Encabezado: foreign purchase orders (025 TOrdenExterior).
+CREATE TABLE Orden_Exterior_Encabezado (
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Orden_Id int NOT NULL, Aduana_Id int NULL, Bodega_Id int NULL, Incoterm_Id int NULL,
+    Moneda_Id int NULL, Pais_Id int NULL, Prov_Id int NULL, Transporte_Id int NULL, Orden_Fecha_Entrega datetime NULL,
+    Orden_Fecha_Confirmacion datetime NULL, Orden_Fecha_Embarque datetime NULL, Orden_Fecha_Arribo datetime NULL,
+    Orden_Tipo_Transito varchar(10) NULL, Orden_Comentario varchar(500) NULL, Orden_Costo_Bruto float NULL, Orden_Costo_Neto float NULL,
+    Orden_Descuento float NULL, Orden_ProntoPago float NULL, Orden_Descuento_Global float NULL, Orden_Impuesto float NULL,
+    Orden_Estado varchar(10) NULL, Orden_Fecha_Crea datetime NULL, Orden_Usuario_Crea int NULL, Orden_Fecha_Aplica datetime NULL,
+    Orden_Usuario_Aplica int NULL, Orden_Fecha_Anula datetime NULL, Orden_Usuario_Anula int NULL, Orden_Consignacion bit NULL,
+    Orden_Fecha_Fiscal datetime NULL, Orden_Usuario_Fiscal int NULL, Orden_Costo_Neto_Dolar float NULL, Orden_Cubicaje_Total float NULL,
+    Orden_Cubicaje_Unidad varchar(10) NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)
+)
+GO

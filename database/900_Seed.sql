@@ -282,3 +282,12 @@ INSERT INTO Empresa (Emp_Id, Emp_Nombre) VALUES (7015, 'Empresa 7015')
 GO
 INSERT INTO Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor, Parametro_Fec_Actualizacion) VALUES (7015, 'Formato_Pais', '2', '2024-01-01')
 GO
+-- Branch 1 of company 7015, and the invoice sub-document its tills take when the branch does not
+-- issue e-invoices (ParametroSucursal_Save sets it on the branch's tills).
+INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
+VALUES (7015, 1, 'Sucursal 7015', 1, 1, 1, 1, 1, 1, 1, 0)
+GO
+INSERT INTO SubDocumento_Tipo_Consecutivo (SubDoc_Tipo_Consecutivo, SubDoc_Tipo_Es_Sucursal_FE) VALUES ('NA', 0)
+GO
+INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica) VALUES (7015, 701501, 'Factura 7015', 1, 'NA', 0)
+GO

@@ -427,7 +427,7 @@ Partial Public Class TExpress
     ''' an exception returns Nothing instead of a reply, so callers must check for Nothing
     ''' before reading the code.
     ''' </summary>
-    Public Function ExpOrden_Insert(ByVal pConexion As String, ByVal pDatos As TRegExpOrden, ByVal pVentaMultiple_Suc As Boolean) As TRegExpOrdenRespuesta
+    Public Function ExpOrden_Insert(ByVal pConexion As String, ByVal pDatos As TRegExpOrden, Optional ByVal pVentaMultiple_Suc As Boolean = False) As TRegExpOrdenRespuesta
         Try
             If ValidarConexion(pConexion) Then
                 'El objeto que se va a insertar.

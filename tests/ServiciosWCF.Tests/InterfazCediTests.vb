@@ -101,6 +101,24 @@ Public Class InterfazCediTests
         End Using
     End Function
 
+    ' Sending: a queued order already sent to the warehouse (state EN) leaves the queue for its
+    ' history without being sent again.
+    <Fact>
+    Public Sub Enviar_SacaDeLaColaElPedidoYaEnviado()
+        Escalar("Insert Into Pedido_Encabezado (Emp_Id, Suc_Id, Pedido_Id, CEDI_Id, Bodega_Cedi, Orden_Id, Pedido_Tipo, Pedido_Prefactura, Pedido_Costo_Bruto, Pedido_Descuento, " &
+                "Pedido_Impuesto, Pedido_Costo_Neto, Pedido_Estado, Pedido_Usuario_Crea, Pedido_Fecha_Crea, Pedido_Fecha_Aplica, Pedido_Usuario_Aplica, Pedido_Fecha_Anula, " &
+                "Pedido_Usuario_Anula, Pedido_Fecha_Prepara, Pedido_Usuario_Prepara, Pedido_Lineas, Pedido_Cantidad, Pedido_Costo_Neto_Dolar, Pedido_Tipo_Transito, " &
+                "Pedido_Observacion, Pedido_Sugerido, Tipo_PVD, Pedido_Saldo_CEDI, Pedido_Estado_Interfaz, Tipo_Articulo_Id, Pedido_Transporte, Cliente_Id, Prov_Id, " &
+                "Agencia_Id, Pedido_Factura_Directo) Values (@e, 1, 1, 1, 1, 0, 1, 0, 0, 0, 0, 0, 'AP', 1, '2030-01-01', '2030-01-01', 1, '1900-01-01', 0, '1900-01-01', 0, " &
+                "1, 4, 0, 'N', 'Pedido 2315', 0, 0, 0, 'EN', 1, 0, 0, 0, 0, 0)")
+        Escalar("Insert Into CEDI_Interfaz_Cola_Envio (Cola_Id, Emp_Id, Suc_Id, CEDI_Id, Bodega_Id, Documento_Id, Documento_Tipo, Cola_Fecha, Cola_Intentos_Envio, Cola_Msg_Error) " &
+                "Values (@e, @e, 1, 1, 1, 1, 'PED', '2030-01-01', 0, '')")
+
+        Assert.Equal("", New WCFInterfazCedi().Interfaz_Tercero_Enviar_Documentos_Masivo(""))
+
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From CEDI_Interfaz_Cola_Envio Where Emp_Id = @e")))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From CEDI_Interfaz_Cola_Envio_Hist Where Emp_Id = @e And Documento_Tipo = 'PED'")))
+    End Sub
 
     ' Receiving: a delivery the log holds as received ("EX") only has its control removed; one
     ' whose only entry failed ("FA") is processed again, and here its missing order marks the control.
