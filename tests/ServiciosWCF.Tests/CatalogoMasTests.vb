@@ -3,7 +3,7 @@ Imports WELVAVEX.AccesoTablas
 Imports ServiciosWCF
 
 ''' <summary>
-''' More jobs of WCFCatalogo, one round trip each through the service as the site creates it, with a
+''' More jobs of WCFCatalogo, WCFCatalogoAux and WCFCatalogoAux2, one round trip each through the services as the site creates them, with a
 ''' token from the seeded login. Company 7015 keeps these rows apart.
 ''' </summary>
 Public Class CatalogoMasTests

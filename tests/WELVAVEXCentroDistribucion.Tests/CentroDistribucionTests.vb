@@ -14,11 +14,15 @@ Public Module Base
         Return New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion
     End Function
 
+    ' One company per call, never the same twice in a run: tests of this project run side by side.
     Public Function Empresa_Nueva() As Integer
         SyncLock _Azar
-            Return 12000 + _Azar.Next(1, 999)
+            If _Ultima = 0 Then _Ultima = 12000 + _Azar.Next(0, 900)
+            _Ultima += 1
+            Return _Ultima
         End SyncLock
     End Function
+    Private _Ultima As Integer
 
     Public Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
         Using vConexion As New SqlConnection(Cadena)
