@@ -195,3 +195,29 @@ CREATE TABLE Apartado (
     PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
 )
 GO
+-- Presale lines, as loading a presale for invoicing reads them (TPreventa.Carga_Detalle_Preventa_Facturar,
+-- WCFPreventa.Preventas_Cargar_Detalle_Facturar).
+CREATE TABLE PV_Preventa_Detalle (
+    Emp_Id int NOT NULL,
+    TipoDoc_id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Preventa_Id bigint NOT NULL,
+    Detalle_Id int NOT NULL,
+    Articulo_Id varchar(50) NULL,
+    Bodega_Id int NULL,
+    Detalle_Fecha datetime NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Precio_Unitario float NULL,
+    Detalle_Descuento_Monto float NULL,
+    Detalle_Descuento_Porc float NULL,
+    Detalle_Gasto_Monto float NULL,
+    Detalle_Impuesto_Monto float NULL,
+    Detalle_Impuesto_Porc float NULL,
+    Detalle_Total float NULL,
+    Detalle_Tiene_Serie bit NULL,
+    Detalle_Precio_Original float NULL,
+    Detalle_Interfaz_Autorizacion varchar(50) NULL,
+    Detalle_Venta_Extraordinaria bit NULL,
+    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Preventa_Id, Detalle_Id)
+)
+GO

@@ -28,3 +28,96 @@ CREATE TABLE INV_Pedidos_Esp_Detalle (
     PRIMARY KEY (Emp_Id, Suc_Id, Pedido_Id, Detalle_Id)
 )
 GO
+
+-- WCFInventarioAux pre-invoices (012 TPrefacProforma): the header the lock/unlock/locked-list
+-- jobs update and read; columns as the pre-invoice and guide code reads them.
+CREATE TABLE PV_Prefactura_Encabezado (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Prefactura_Id bigint NOT NULL,
+    Proforma_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Vendedor_Id int NULL,
+    Prefactura_Fecha datetime NULL,
+    Prefactura_Fecha_Vencimiento datetime NULL,
+    Prefactura_Cliente varchar(255) NULL,
+    Prefactura_Cliente_Ruta varchar(255) NULL,
+    Prefactura_Credito int NULL,
+    Prefactura_Observacion varchar(500) NULL,
+    Prefactura_Nota_Encabezado varchar(500) NULL,
+    Prefactura_Nota_Pie varchar(500) NULL,
+    Prefactura_Articulos float NULL,
+    Prefactura_Costo float NULL,
+    Prefactura_Porc_Descuento float NULL,
+    Prefactura_Exento float NULL,
+    Prefactura_Gravado float NULL,
+    Prefactura_Subtotal float NULL,
+    Prefactura_Descuento float NULL,
+    Prefactura_Impuesto float NULL,
+    Prefactura_Total float NULL,
+    Prefactura_Estado varchar(2) NULL,
+    Prefactura_Servicios float NULL,
+    Prefactura_Gasto float NULL,
+    Prefactura_Costo_Bonificacion float NULL,
+    Prefactura_Transporte bit NULL,
+    Prefactura_Transporte_Fecha datetime NULL,
+    Prefactura_En_Uso bit NULL,
+    Prefactura_Usuario_Usa int NULL,
+    Prefactura_Fecha_Uso datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Prefactura_Id)
+)
+GO
+
+-- WCFInventarioAux supplier returns (025 TDevolucionProveedor): the header whose state
+-- ValidaEstadoDevolucion reads before a change.
+CREATE TABLE Inv_Dev_Proveedor_Encabezado (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Bodega_Id int NOT NULL,
+    Devolucion_Id bigint NOT NULL,
+    Boleta_Id int NULL,
+    Devolucion_Estado varchar(2) NULL,
+    Proveedor_Id int NULL,
+    Usuario_Id int NULL,
+    Devolucion_Fecha datetime NULL,
+    Devolucion_Usuario_Aplica int NULL,
+    Devolucion_Fecha_Aplica datetime NULL,
+    Devolucion_Observacion varchar(500) NULL,
+    Devolucion_Subtotal_Exento float NULL,
+    Devolucion_Subtotal_Gravado float NULL,
+    Devolucion_Desc_Exento float NULL,
+    Devolucion_Desc_Gravado float NULL,
+    Devolucion_Impuesto float NULL,
+    Devolucion_Total float NULL,
+    Devolucion_Total_Dolar float NULL,
+    Devolucion_Tipo_Cambio float NULL,
+    Devolucion_Subtotal_Exento_Proveedor float NULL,
+    Devolucion_Subtotal_Gravado_Proveedor float NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Devolucion_Id)
+)
+GO
+
+-- WCFInventarioAux distribution to branches (012 TDistribucion): the header ListDist reads
+-- before a delete.
+CREATE TABLE Inv_Dist_Encabezado (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Dist_Id bigint NOT NULL,
+    Consecutivo int NULL,
+    Dist_Estado varchar(2) NULL,
+    Dist_Comentario varchar(500) NULL,
+    Dist_Porcentaje float NULL,
+    Dist_Politica int NULL,
+    Dist_Clase varchar(10) NULL,
+    Boleta_Tipo int NULL,
+    Boleta_Id bigint NULL,
+    Dist_Fecha_Crea datetime NULL,
+    Dist_Fecha_Aplica datetime NULL,
+    Dist_Fecha_PreDistribucion datetime NULL,
+    Dist_Usuario_Crea bigint NULL,
+    Dist_Usuario_Aplica bigint NULL,
+    Prov_Distribuye bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Dist_Id)
+)
+GO

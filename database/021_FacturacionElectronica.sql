@@ -217,3 +217,21 @@ CREATE TABLE FE_Cola_Contingencia_Histo (
     Factura_Clave_Numerica varchar(50) NULL
 )
 GO
+-- The usable credit of a return (TDevolucion.List_Devolucion_Nota, WCFFacturacion.Devolucion_List_Nota)
+-- reads these columns of the return and the class of the ticket it was issued as.
+ALTER TABLE Factura_Devolucion ADD Cliente_Id int NULL
+GO
+ALTER TABLE Factura_Devolucion ADD Devolucion_Fecha datetime NULL
+GO
+ALTER TABLE Factura_Devolucion ADD Devolucion_Total float NULL
+GO
+ALTER TABLE Factura_Devolucion ADD Devolucion_Saldo float NULL
+GO
+ALTER TABLE Factura_Devolucion ADD Devolucion_Gastado float NULL
+GO
+ALTER TABLE Factura_Devolucion ADD Devolucion_Efectivo int NULL
+GO
+ALTER TABLE Ticket_Encabezado ADD Factura_Clase int NULL
+GO
+ALTER TABLE Factura_Encabezado ADD Factura_Clase int NULL
+GO
