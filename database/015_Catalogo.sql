@@ -256,3 +256,34 @@ CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Es_Sucursal_FE bit NULL
 )
 GO
+CREATE TABLE Receptor (
+    Id bigint NOT NULL PRIMARY KEY,
+    Nombre varchar(200) NULL,
+    TipoIdentificacion varchar(10) NULL,
+    NumIdentificacion varchar(50) NULL,
+    NumIdentificacion_Con_Formato varchar(50) NULL,
+    NumIdentificacionExtranjero varchar(50) NULL,
+    NombreComercial varchar(200) NULL,
+    IdProvincia varchar(10) NULL,
+    IdCanton varchar(10) NULL,
+    IdDistrito varchar(10) NULL,
+    IdBarrio varchar(10) NULL,
+    OtrasSenas varchar(500) NULL,
+    CodigoPaisTel varchar(10) NULL,
+    NumeroTel varchar(30) NULL,
+    CodigoPaisFax varchar(10) NULL,
+    NumeroFax varchar(30) NULL,
+    CorreoElectronico varchar(200) NULL,
+    Identificacion_Formato int NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE Tipo_Exoneracion (
+    Consecutivo bigint NULL,
+    Emp_Id int NOT NULL,
+    Tipo_Exoneracion_Id int NOT NULL,
+    Tipo_Exoneracion_Nombre varchar(200) NULL,
+    Tipo_Exoneracion_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Tipo_Exoneracion_Id)
+)
+GO

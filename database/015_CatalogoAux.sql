@@ -256,3 +256,132 @@ CREATE TABLE Taller_Parametros (
     PRIMARY KEY (Emp_Id, Taller_Id, Parametro_Nombre)
 )
 GO
+CREATE TABLE Caja_Lector (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Caja_Id int NOT NULL,
+    Lector_Puerto varchar(50) NULL,
+    Lector_BitsXSegundo int NULL,
+    Lector_BitDato int NULL,
+    Lector_Paridad varchar(20) NULL,
+    Lector_ParadaBit int NULL,
+    Lector_ControlFujo varchar(20) NULL,
+    Lector_InicioCodigo int NULL,
+    Lector_FinalCodigo int NULL,
+    Lector_CodigoPeso varchar(20) NULL,
+    Lector_InicioPeso int NULL,
+    Lector_FinalPeso int NULL,
+    Caja_Lector_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id)
+)
+GO
+CREATE TABLE Cliente_Tarjeta (
+    Emp_Id int NOT NULL,
+    Cliente_Id bigint NOT NULL,
+    Tarjeta_Detalle_Id int NOT NULL,
+    Tarjeta_Id int NULL,
+    Tarjeta_Nombre varchar(100) NULL,
+    Tarjeta_Numero varchar(50) NULL,
+    Tarjeta_Vence varchar(10) NULL,
+    Tarjeta_Codigo varchar(10) NULL,
+    Tarjeta_Fec_Ult_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Cliente_Id, Tarjeta_Detalle_Id)
+)
+GO
+CREATE TABLE Autorizador_Tarjeta (
+    Emp_Id int NOT NULL,
+    Autorizador_Id int NOT NULL,
+    Autorizador_Nombre varchar(100) NULL,
+    Autorizador_Codigo varchar(50) NULL,
+    Autorizador_Activo bit NULL,
+    Autorizador_Cierre_Automatico bit NULL,
+    Autorizador_Monto_Minimo_Voucher decimal(18,2) NULL,
+    Autorizador_Terminal_Operacion varchar(50) NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Autorizador_Id)
+)
+GO
+CREATE TABLE Articulo_x_Proveedor (
+    Emp_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Prov_Id int NOT NULL,
+    Prov_Parte varchar(50) NULL,
+    Prov_Principal bit NULL,
+    Prov_costo float NULL,
+    Prov_Desc_Financiero float NULL,
+    Prov_Desc_Comercial float NULL,
+    Prov_Disponible bit NULL,
+    Prov_Factor_Empaque float NULL,
+    Prov_Impuesto_Especifico float NULL,
+    Prov_Monto_Estiba float NULL,
+    Prov_Bonificacion_Monto float NULL,
+    Prov_Precio_Maximo decimal(18,4) NULL,
+    Prov_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id)
+)
+GO
+CREATE TABLE Inv_Pedido_Web_Estatus (
+    Emp_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Prefactura_id bigint NOT NULL,
+    Pedidoweb_id bigint NOT NULL,
+    Pedidoweb_Suc_id int NULL,
+    Cliente_Id bigint NULL,
+    Estado_id int NULL,
+    Prefactura_Fecha datetime NULL,
+    Pedidoweb_Cantidad_Lineas bigint NULL,
+    Pedidoweb_Fec_Ult_Actualizacion datetime NULL,
+    Pedidoweb_Observacion varchar(500) NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Prefactura_id, Pedidoweb_id)
+)
+GO
+CREATE TABLE Inv_Pedido_Web_Estatus_Detalle (
+    Emp_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Prefactura_id bigint NOT NULL,
+    Pedidoweb_id bigint NOT NULL,
+    Detalle_id int NOT NULL,
+    Estado_id int NULL,
+    Detalle_Fecha datetime NULL,
+    Detalle_Suc_id int NULL,
+    Detalle_Caja_id int NULL,
+    Detalle_Tipo_Documento int NULL,
+    Detalle_Documento_id bigint NULL,
+    Detalle_Prov_id int NULL,
+    Detalle_Agencia_id int NULL,
+    Usuario_id int NULL,
+    Detalle_Observacion varchar(500) NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Prefactura_id, Pedidoweb_id, Detalle_id)
+)
+GO
+CREATE TABLE Articulo_Sustituto (
+    Emp_Id int NOT NULL,
+    Sustituto_Id int NOT NULL,
+    Sustituto_Nombre varchar(200) NULL,
+    Sustituto_Estado varchar(10) NULL,
+    Usuario_Id int NULL,
+    Sustituto_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Sustituto_Id)
+)
+GO
+CREATE TABLE Articulo_Sustituto_Detalle (
+    Emp_Id int NOT NULL,
+    Sustituto_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Sustituto_Tipo varchar(10) NULL,
+    Sustituto_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Sustituto_Id, Articulo_Id)
+)
+GO
+CREATE TABLE Cliente_Afiliado (
+    Emp_Id int NOT NULL,
+    Cliente_Id bigint NOT NULL,
+    Afiliado_Id int NOT NULL,
+    Afiliado_Nombre varchar(200) NULL,
+    Afiliado_CodigoInterno varchar(50) NULL,
+    Afiliado_Parentesco varchar(50) NULL,
+    Afiliado_Estado varchar(1) NULL,
+    Afiliado_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Cliente_Id, Afiliado_Id)
+)
+GO
