@@ -116,7 +116,7 @@ Public Class TPedidoWebEstatus
             With Q
                 .Selected(New TField("A", "Emp_id"))
                 .Selected(New TField("A", "Suc_id"))
-                .Selected(New TField("A", "Prefactura_id", "Prefactura"))
+                .Selected(New TField("A", "Prefactura_id"))
                 .Selected(New TField("A", "Pedidoweb_id"))
                 .Selected(New TField("A", "Pedidoweb_Suc_id"))
                 .Selected(New TField("A", "Cliente_Id"))
