@@ -68,3 +68,6 @@ CREATE TABLE Tipo_Asientos (
     Empresa int NULL
 )
 GO
+-- Part 014 (TContabilidad): TRegCentroCosto (002) names this column Actualizacion (datetime).
+ALTER TABLE Catalogo_Centro_Costo ADD Actualizacion datetime NULL
+GO

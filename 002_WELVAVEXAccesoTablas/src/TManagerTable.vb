@@ -115,6 +115,10 @@ Public MustInherit Class TManagerTable
     End Function
 
     Public Function DesEncriptarStringAES(ByVal pValor_Desencriptar As String) As String
+        Return DescifrarAES(pValor_Desencriptar)
+    End Function
+
+    Friend Shared Function DescifrarAES(ByVal pValor_Desencriptar As String) As String
         Dim _Reijndael As New RijndaelManaged
         Dim _Hash_MD5 As New MD5CryptoServiceProvider
         Dim _Crypto_Tranformado As ICryptoTransform

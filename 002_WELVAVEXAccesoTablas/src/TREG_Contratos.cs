@@ -142,6 +142,7 @@ namespace WELVAVEX.AccesoTablas
         public int id_area { get; set; }
         public string Descripcion_area { get; set; }
         public int Detalle_id { get; set; }
+        public string MsgError { get; set; }
 
         public TREG_Contratos_Detalle()
         {
@@ -192,6 +193,7 @@ namespace WELVAVEX.AccesoTablas
             Descripcion_departamento = ""; Descripcion_tipo = "";
             Descripcion_area = "";
             Detalle_id = 0;
+            MsgError = "";
         }
     }
 }

@@ -14,6 +14,7 @@ Namespace WELVAVEX.AccesoTablas
         Public Property Mes As Integer
         Public Property NumNomina As Integer
         Public Property StrEstado As String = ""
+        Public Property MsgError As String = ""
         Public Property TipoPlanilla As Integer
     End Class
 End Namespace

@@ -173,5 +173,13 @@ Public Class TRegBitacoraGeneral
         Me._Dato3 = ""
         Me._Sincroniza = False
     End Sub
+    ''' <summary>The accounting log's fields (part 014, CB_BitacoraGeneral).</summary>
+    Public Property tipo_mov As String = ""
+    Public Property tipo_doc As String = ""
+    Public Property Documento As String = ""
+    Public Property Comentario As String = ""
+    Public Property empresa As Integer
+    Public Property modulo As String = ""
+    Public Property Usuario As String = ""
 End Class
 End Namespace

@@ -92,6 +92,14 @@ Public Class TRegCentroCosto
         End Set
     End Property
 
+    ''' <summary>
+    ''' Error text of the last operation (part 014); it and the fields after it are not columns of
+    ''' the table: Cuenta is the account of an account-by-cost-centre lookup.
+    ''' </summary>
+    Public Property MsgError As String = ""
+    Public Property Cuenta As Integer
+    Public Property Usuario_Modifica As String = ""
+
     Public Sub Initialize()
         _Empresa = 0
         _ID = ""

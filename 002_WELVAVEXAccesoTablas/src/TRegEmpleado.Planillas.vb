@@ -76,6 +76,12 @@ Namespace WELVAVEX.AccesoTablas
         Public Property NIT As String = ""
         Public Property NomCompleto As String = ""
         Public Property NomCompleto2 As String = ""
+        ''' <summary>Nombre, Apellido1 and Apellido2, each trimmed, joined by spaces.</summary>
+        Public ReadOnly Property NombreCompleto As String
+            Get
+                Return Trim(Nombre) & " " & Trim(Apellido1) & " " & Trim(Apellido2)
+            End Get
+        End Property
         Public Property NumAsegurado As String = ""
         Public Property NumTarjeta As String = ""
         Public Property NumeroContratoPC As String = ""
@@ -88,6 +94,7 @@ Namespace WELVAVEX.AccesoTablas
         Public Property Prestamo_Pendiente As Boolean
         Public Property Puesto As Integer
         Public Property RHUbicacionFotos As String = ""
+        Public Property RHUbicacionFotosEmpresa As String = ""
         Public Property ReportaAJefe As Integer
         Public Property ReportarA As Integer
         Public Property ReportarARelojMarcador As Integer

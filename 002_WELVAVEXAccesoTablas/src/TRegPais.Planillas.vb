@@ -6,5 +6,6 @@ Namespace WELVAVEX.AccesoTablas
         Public Property Usuario_Fecha_Actualiza As Date = New Date(1900, 1, 1)
         Public Property Usuario_Modifica As String = ""
         Public Property codigo As String = ""
+        Public Property MsgError As String = ""
     End Class
 End Namespace

@@ -578,5 +578,7 @@ Public Class TRegSucursal
     ' Members part 011 (TSucursal) reads and writes.
     Public Property Direccion_FE As String
     Public Property Eco_TipoMenu As Integer
+    ' Reason of a failed lookup, read by part 014 (TOperacion).
+    Public Property MsgError As String
 End Class
 End Namespace

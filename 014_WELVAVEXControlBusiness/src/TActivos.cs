@@ -1,5 +1,6 @@
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.ActivosFijos;
+using TDepartamentos = WELVAVEX.Planillas.TDepartamentos;
 
 using WELVAVEX.Mensajes;
 using System;
@@ -50,9 +51,9 @@ namespace WELVAVEX.ControlBusiness
         /// <param name="Empresa"></param>
         /// <param name="Numero"></param> 
         /// <returns> TRegActivos Cols </returns>
-        public TREG_ActivosFijos Activos_Consulta(string pConexion, int Empresa, int Numero)
+        public TREG_Contratos_Detalle Activos_Consulta(string pConexion, int Empresa, int Numero)
         {
-            TREG_ActivosFijos response = new TREG_ActivosFijos();
+            TREG_Contratos_Detalle response = new TREG_Contratos_Detalle();
 
             try
             {
@@ -72,7 +73,7 @@ namespace WELVAVEX.ControlBusiness
                 }
                 else
                 {
-                    response = new TREG_ActivosFijos { MsgError = "Conexión inválida" };
+                    response = new TREG_Contratos_Detalle { MsgError = "Conexión inválida" };
                 }
 
                 _Transaccion.Conexion.Close();
@@ -80,7 +81,7 @@ namespace WELVAVEX.ControlBusiness
             }
             catch (Exception ex)
             {
-                response = new TREG_ActivosFijos { MsgError = ex.Message };
+                response = new TREG_Contratos_Detalle { MsgError = ex.Message };
                 // The logged context name is "Permisos_Consulta", not this method's name, so
                 // search the log under that label.
                 Metodos.Save_Msg(this, ex.Message, "Permisos_Consulta");
@@ -97,9 +98,9 @@ namespace WELVAVEX.ControlBusiness
         /// <param name="Empresa"></param>
         /// <param name="Numero"></param> 
         /// <returns> TRegActivos Cols </returns>
-        public TREG_ActivosFijos Activos_Consulta_String(string pConexion, int Empresa, string Numero)
+        public TREG_Contratos_Detalle Activos_Consulta_String(string pConexion, int Empresa, string Numero)
         {
-            TREG_ActivosFijos response = new TREG_ActivosFijos();
+            TREG_Contratos_Detalle response = new TREG_Contratos_Detalle();
 
             try
             {
@@ -118,7 +119,7 @@ namespace WELVAVEX.ControlBusiness
                 }
                 else
                 {
-                    response = new TREG_ActivosFijos { MsgError = "Conexión inválida" };
+                    response = new TREG_Contratos_Detalle { MsgError = "Conexión inválida" };
                 }
 
                 _Transaccion.Conexion.Close();
@@ -126,7 +127,7 @@ namespace WELVAVEX.ControlBusiness
             }
             catch (Exception ex)
             {
-                response = new TREG_ActivosFijos { MsgError = ex.Message };
+                response = new TREG_Contratos_Detalle { MsgError = ex.Message };
                 // Logged under "Permisos_Consulta", the same label as the numeric lookup.
                 Metodos.Save_Msg(this, ex.Message, "Permisos_Consulta");
                 return response;
@@ -141,7 +142,7 @@ namespace WELVAVEX.ControlBusiness
         /// <param name="pConexion">Parametros de conexión</param>
         /// <param name="pActivos">Registro para modificar</param> 
         /// <returns> string Mensaje de error </returns>
-        public string Activos_Modificar(string pConexion, TREG_ActivosFijos pActivos)
+        public string Activos_Modificar(string pConexion, TREG_Contratos_Detalle pActivos)
         {
             try
             {
@@ -189,7 +190,7 @@ namespace WELVAVEX.ControlBusiness
         /// <param name="pConexion">Parametros de conexión</param>
         /// <param name="pActivos">Registro a guardar</param> 
         /// <returns> string Mensaje de error </returns>
-        public string Activos_Guardar(string pConexion, TREG_ActivosFijos pActivos)
+        public string Activos_Guardar(string pConexion, TREG_Contratos_Detalle pActivos)
         {
             try
             {
@@ -1116,7 +1117,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     // The result DataSet is the _Data of the detail object, filled by
                     // Validacion_Masiva from pDsArticulos, pAccion and pUsuario.
-                    response = _Cont_Detalle._Data;
+                    response = _Cont_Detalle.Data;
                 }
                 else
                 {

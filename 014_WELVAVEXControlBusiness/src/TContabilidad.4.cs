@@ -1,4 +1,3 @@
-using WELVAVEX.AccesoDatos.Base;
 using WELVAVEX.AccesoTablas;
 using System.Collections.Generic;
 using System.Linq;
@@ -280,14 +279,14 @@ namespace WELVAVEX.ControlBusiness
             _CatalogoXCentroCosto = new WELVAVEX.Contabilidad.TCatalogoXCentroCosto(_Transaccion.Conexion);
 
             _CentroCosto.Cols.Empresa = pEmpresa;
-            _CentroCosto.Cols.ID = pCuentaHijo;
+            _CentroCosto.Cols.ID = pCuentaHijo.ToString();
             if (_CentroCosto.ListKey())
             {
                 _CatalogoXCentroCosto.Cols.Empresa = pEmpresa;
                 _CatalogoXCentroCosto.Cols.ID = pCuentaHijo;
                 // The link uses the ID read back from the cost center, not the parameter, so it
                 // only points to a row that exists.
-                _CatalogoXCentroCosto.Cols.Centro_Costo = _CentroCosto.Cols.ID;
+                _CatalogoXCentroCosto.Cols.Centro_Costo = System.Convert.ToInt32(_CentroCosto.Cols.ID);
                 if (!_CatalogoXCentroCosto.GuardarSP())
                 {
                     pError.Campo3 = "Catalogo_AsociarCuenta_CentroCostoAut GuardarSP: " + _CatalogoXCentroCosto.MsgError;
@@ -515,7 +514,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _CentroCosto = new WELVAVEX.Contabilidad.TCentroCosto(_Transaccion.Conexion);
                     _CentroCosto.Cols.Empresa = pEmpresa;
-                    _CentroCosto.Cols.ID = pId;
+                    _CentroCosto.Cols.ID = pId.ToString();
                     // When ListKey fails, an empty record carrying only the error text is
                     // returned.
                     if (_CentroCosto.ListKey())
@@ -758,7 +757,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _CentroCosto = new WELVAVEX.Contabilidad.TCentroCosto(_Transaccion.Conexion);
                     _CentroCosto.Cols.Empresa = pEmpresa;
-                    _CentroCosto.Cols.ID = pCentroC;
+                    _CentroCosto.Cols.ID = pCentroC.ToString();
                     _CentroCosto.Cols.Cuenta = pCuenta;
                     if (_CentroCosto.ListKey_CXCC())
                     {
@@ -1000,7 +999,7 @@ namespace WELVAVEX.ControlBusiness
                 if (ValidarConexion(pConexion))
                 {
                     _CentroCosto = new WELVAVEX.Contabilidad.TCentroCosto(_Transaccion.Conexion);
-                    _CentroCosto.Cols.ID = pID;
+                    _CentroCosto.Cols.ID = pID.ToString();
                     _CentroCosto.Cols.Empresa = pEmpresa;
                     if (!_CentroCosto.Eliminar())
                     {

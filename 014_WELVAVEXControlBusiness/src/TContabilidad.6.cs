@@ -440,7 +440,7 @@ namespace WELVAVEX.ControlBusiness
                         throw new Exception(_CatalogoXCentroCosto.MsgError);
                     }
                     _CentroCosto.Cols.Empresa = pEmpresa;
-                    _CentroCosto.Cols.ID = pIdCC;
+                    _CentroCosto.Cols.ID = pIdCC.ToString();
                     _CentroCosto.ListKey();
                     lCentroC = _CentroCosto.Cols.Centro_Costo;
                     // Cost-centre codes use the same parent rule as account codes, so PadreCta
@@ -450,7 +450,7 @@ namespace WELVAVEX.ControlBusiness
                     _CentroCosto.ListKeyCentroCosto();
                     // The ID read after the parent lookup decides whether the inner recursion
                     // continues.
-                    lIdCentro = _CentroCosto.Cols.ID;
+                    lIdCentro = Convert.ToInt32(_CentroCosto.Cols.ID);
                     Contabilidad_ActualizaUtilidadxCentroCosto(pEmpresa, pCuentaId, lIdCentro, pUtilidad);
                 }
                 // After the cost-centre chain, the walk moves to the parent account and repeats

@@ -1,5 +1,5 @@
 using System;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Contabilidad;
 using WELVAVEX.AccesoTablas;
 

@@ -236,7 +236,7 @@ namespace WELVAVEX.ControlBusiness
                             if (pPorPeriodo)
                             {
                                 //Actualizar los estados del encabezado del asiento para luego ser mayorizados
-                                if (!_EncabezadoAsientoMayoriza.GuardarMasivo(new ParamFilter() { Empresa = pEmpresa, Estado = 2, Fecha = pFecha }))
+                                if (!_EncabezadoAsientoMayoriza.GuardarMasivo(new ParamFilter() { Empresa = pEmpresa, Estado = "2", Fecha = pFecha }))
                                 {
                                     throw new Exception(_EncabezadoAsientoMayoriza.MsgError);
                                 }
@@ -252,7 +252,7 @@ namespace WELVAVEX.ControlBusiness
                                     if (!_EncabezadoAsientoMayoriza.GuardarMasivo(new ParamFilter()
                                     {
                                         Empresa = pEmpresa,
-                                        Estado = 2,
+                                        Estado = "2",
                                         Fecha = pFecha,
                                         intTipo = pTipo,
                                         NumeroInt = pNumero,

@@ -1,4 +1,4 @@
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Seguridad;
 
 using System.Data;

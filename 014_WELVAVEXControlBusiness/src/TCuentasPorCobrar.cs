@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.ServiceModel;
+// LD is what these lines call the program's WELVAVEX namespaces.
+using LD = WELVAVEX;
 
 
 namespace WELVAVEX.ControlBusiness
@@ -643,7 +645,7 @@ namespace WELVAVEX.ControlBusiness
             {
                _Facturas = new LD.CuentasPorCobrar.TCXCFactura(_Transaccion.Conexion);
 
-               __Tabla = _Facturas.Listar(pParam);
+               if (_Facturas.Listar(pParam)) __Tabla = _Facturas.ColsList;
             }
             else
                __Tabla.Add(new WELVAVEX.AccesoTablas.TRegCXCFactura { MsgError = "Conexión inválida" });
@@ -857,9 +859,9 @@ namespace WELVAVEX.ControlBusiness
       /// returns null on any failure and leaves the reason in MsgErrores. A null or empty address
       /// ends up on that path through the exception it raises.
       /// </summary>
-      private WELVAVEX.ControlBusiness.WCF_FE.FacturaElectronicaClient CreaServicioWebFE(string pFE_Uri)
+      private WELVAVEX.FacturacionElectronica.WCF_FE.FacturaElectronicaClient CreaServicioWebFE(string pFE_Uri)
       {
-         WELVAVEX.ControlBusiness.WCF_FE.FacturaElectronicaClient webSrvFE = null;
+         WELVAVEX.FacturacionElectronica.WCF_FE.FacturaElectronicaClient webSrvFE = null;
 
          try
          {
@@ -888,7 +890,7 @@ namespace WELVAVEX.ControlBusiness
             binding.CloseTimeout = oTimeOut;
 
 
-            webSrvFE = new WELVAVEX.ControlBusiness.WCF_FE.FacturaElectronicaClient();
+            webSrvFE = new WELVAVEX.FacturacionElectronica.WCF_FE.FacturaElectronicaClient();
             webSrvFE.Endpoint.Binding = binding;
             // Only the URI changes. The identity and headers from the client's configured endpoint
             // are kept.
@@ -916,7 +918,7 @@ namespace WELVAVEX.ControlBusiness
          bool retorno = false;
 
          // Realiza la llamada al Servicio Web de Facturación Electrónica con la factura ya calculada.
-         WELVAVEX.ControlBusiness.WCF_FE.FacturaElectronicaClient webSrvFE = CreaServicioWebFE(cxcParam.URL_FE);
+         WELVAVEX.FacturacionElectronica.WCF_FE.FacturaElectronicaClient webSrvFE = CreaServicioWebFE(cxcParam.URL_FE);
 
          try
          {
@@ -948,11 +950,11 @@ namespace WELVAVEX.ControlBusiness
             string lcNumDocumento = facturaFE.Llave;
 
             // Cabecero.
-            WELVAVEX.ControlBusiness.WCF_FE.Factura objFactura = new WELVAVEX.ControlBusiness.WCF_FE.Factura()
+            WELVAVEX.FacturacionElectronica.WCF_FE.Factura objFactura = new WELVAVEX.FacturacionElectronica.WCF_FE.Factura()
             {
                IdEmisor = lnIdEmisor.ToString(),
                IdOrigen = string.IsNullOrEmpty(lcIdOrigen) ? string.Empty : lcIdOrigen,
-               TipoDoc = WELVAVEX.ControlBusiness.WCF_FE.TipoDocumento.FA,
+               TipoDoc = WELVAVEX.FacturacionElectronica.WCF_FE.TipoDocumento.FA,
                Sucursal = cxcFactura.Sucursal.ToString(),
                Caja = 1,
                NumDocumento = lcNumDocumento,
@@ -962,25 +964,25 @@ namespace WELVAVEX.ControlBusiness
                MontoDescuento = cxcFactura.Descuento,
                MontoImpuesto = cxcFactura.ImpVentas,
                FechaImpresion = cxcFactura.Fecha,
-               Moneda = WELVAVEX.ControlBusiness.WCF_FE.Moneda.CRC,
+               Moneda = WELVAVEX.FacturacionElectronica.WCF_FE.Moneda.CRC,
                TipoCambio = 1,
                IdReceptor = lnIdReceptor,
-               CondicionVenta = WELVAVEX.ControlBusiness.WCF_FE.CondicionVenta.CREDITO,
+               CondicionVenta = WELVAVEX.FacturacionElectronica.WCF_FE.CondicionVenta.CREDITO,
                PlazoCredito = cxcCliente.Plazo.ToString(),
                TipoDocReferencia = "",
                ClaveReferencia = "",
                RazonReferencia = "",
                Modulo = 2,
                Origen = "LDCOM-TRANSPORTE",
-               SituacionComprobante = WELVAVEX.ControlBusiness.WCF_FE.SituacionComprobante.Normal,
+               SituacionComprobante = WELVAVEX.FacturacionElectronica.WCF_FE.SituacionComprobante.Normal,
                Nocia = string.Empty
             };
 
             // Líneas del detalle.
-            List<WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalle> oDetalle = new List<WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalle>();
+            List<WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalle> oDetalle = new List<WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalle>();
             // The whole invoice is sent as one service line with quantity 1, priced at the invoice
             // subtotal.
-            oDetalle.Add(new WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalle()
+            oDetalle.Add(new WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalle()
             {
                IdDetalle = 1,
                Cantidad = 1,
@@ -998,10 +1000,10 @@ namespace WELVAVEX.ControlBusiness
             });
 
             // Impuestos.
-            List<WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalleImpuestos> oDetalle_Impuestos = new List<WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalleImpuestos>();
+            List<WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalleImpuestos> oDetalle_Impuestos = new List<WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalleImpuestos>();
             // The tax entry uses IdDetalle 1 to point to the single line above. Both must change
             // together if more lines are added.
-            oDetalle_Impuestos.Add(new WELVAVEX.ControlBusiness.WCF_FE.FacturaDetalleImpuestos()
+            oDetalle_Impuestos.Add(new WELVAVEX.FacturacionElectronica.WCF_FE.FacturaDetalleImpuestos()
             {
                IdDetalle = 1,
                IdDetalleImpuesto = 1,
@@ -1027,7 +1029,7 @@ namespace WELVAVEX.ControlBusiness
             objFactura.MediosPago = oPagos.ToArray();
 
             // Consulta si la factura ya fue procesada en el servicio web.
-            WELVAVEX.ControlBusiness.WCF_FE.FacturaElectronicaResultado oWebResult = webSrvFE.ConsultarFactura(lcNumDocumento);
+            WELVAVEX.FacturacionElectronica.WCF_FE.FacturaElectronicaResultado oWebResult = webSrvFE.ConsultarFactura(lcNumDocumento);
 
             // A null lookup result blocks the submission. So does a result that already carries a
             // consecutive number. Only an existing record with a blank consecutive number lets the

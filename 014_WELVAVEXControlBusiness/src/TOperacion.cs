@@ -12,7 +12,7 @@ namespace WELVAVEX.ControlBusiness
     {
         private TSucursal _Sucursal;
 
-        public TOperacion() : base(GalvoVel.LDOperacion, GalvoVel.LDSeguridad)
+        public TOperacion() : base(GalvoVel.LDOPERACION, GalvoVel.LDSeguridad)
         {
         }
 

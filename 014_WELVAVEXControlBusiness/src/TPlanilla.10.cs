@@ -1,6 +1,6 @@
 using System;
 using WELVAVEX.AccesoTablas;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Mensajes;
 using WELVAVEX.Planillas;
 using System.Collections.Generic;

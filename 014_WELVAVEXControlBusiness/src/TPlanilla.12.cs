@@ -8,7 +8,7 @@ using WELVAVEX.CuentasPorPagar;
 using WELVAVEX.Mensajes;
 using WELVAVEX.Planillas;
 using WELVAVEX.RH;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 
 namespace WELVAVEX.ControlBusiness
 {
@@ -45,7 +45,7 @@ namespace WELVAVEX.ControlBusiness
                     {
                         _Empleado = new WELVAVEX.Planillas.TEmpleado(pTransaccion.Conexion);
                         //Cambia el estado en Empleado a Inactivo 
-                        _Empleado.cols.estado = "C";
+                        _Empleado.cols.Estado = "C";
                         _Empleado.cols.Empresa = pAccionPersonal.Empresa;
                         _Empleado.cols.Empleado = pAccionPersonal.Empleado_id;
                         _Empleado.cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;
@@ -85,8 +85,8 @@ namespace WELVAVEX.ControlBusiness
                             if (_TipoJornada.ListKey())
                             {
                                 //Calcula salarios
-                                xSalHora = _Aumentos.Cols.SalarioAnterior / _TipoJornada.Cols.HorasPeriodo;
-                                xSalDia = _Aumentos.Cols.SalarioAnterior / _TipoJornada.Cols.DiasPeriodo;
+                                xSalHora = _Aumentos.Cols.SalarioAnterior / (decimal)_TipoJornada.Cols.HorasPeriodo;
+                                xSalDia = _Aumentos.Cols.SalarioAnterior / (decimal)_TipoJornada.Cols.DiasPeriodo;
                                 xSalario_Extranjera = 0;
                                 //Si es Dólares
                                 if (_Empleado.cols.Moneda_Salario == 1)
@@ -216,7 +216,7 @@ namespace WELVAVEX.ControlBusiness
                             if (_Empleado.ListKey())
                             {
                                 //Cambia el estado en Empleado a activo
-                                _Empleado.cols.estado = "A";
+                                _Empleado.cols.Estado = "A";
                                 _Empleado.cols.Empresa = pAccionPersonal.Empresa;
                                 _Empleado.cols.Empleado = pAccionPersonal.Empleado_id;
                                 _Empleado.cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;
@@ -258,7 +258,7 @@ namespace WELVAVEX.ControlBusiness
                             if (_Empleado.ListKey())
                             {
                                 //Cambia el estado en Empleado a Incapacitado
-                                _Empleado.cols.estado = "X";
+                                _Empleado.cols.Estado = "X";
                                 _Empleado.cols.Empresa = pAccionPersonal.Empresa;
                                 _Empleado.cols.Empleado = pAccionPersonal.Empleado_id;
                                 _Empleado.cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using WELVAVEX.AccesoTablas;
+using WELVAVEX.Planillas;
  
 namespace WELVAVEX.ControlBusiness
 {

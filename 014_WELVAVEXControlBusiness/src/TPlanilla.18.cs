@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using WELVAVEX.Planillas;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.AccesoDatos;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Generales;
 using WELVAVEX.Seguridad;
 using WELVAVEX.Mensajes;

@@ -3,7 +3,7 @@ using WELVAVEX.Contabilidad;
 using WELVAVEX.Generales;
 using WELVAVEX.Mensajes;
 using WELVAVEX.Operacion;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Planillas;
 using WELVAVEX.RH;
 using WELVAVEX.Seguridad;

@@ -511,7 +511,7 @@ namespace WELVAVEX.ControlBusiness
                     {
                         // Copy detaches the table from the internal _Data set, so the caller gets
                         // an independent table.
-                        vResultado = _HorarioMarcasJustificacion._Data.Tables[0].Copy();
+                        vResultado = _HorarioMarcasJustificacion.Data.Tables[0].Copy();
                     }
 
 

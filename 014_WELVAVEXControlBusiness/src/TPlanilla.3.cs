@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using WELVAVEX.AccesoTablas;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Bancos;
 using WELVAVEX.Contabilidad;
 using WELVAVEX.Reportes;
@@ -13,10 +13,11 @@ using WELVAVEX.CuentasPorPagar;
 using WELVAVEX.Operacion;
 using WELVAVEX.Generales;
 using WELVAVEX.ActivosFijos;
+using WELVAVEX.Planillas;
 
 namespace WELVAVEX.ControlBusiness
 {
-    public class TPlanilla : TControlBusiness
+    public partial class TPlanilla : TControlBusiness
     {
         public List<TRegEmpleadosJefe> Consulta_EmpleadoJefe(String pConexion, int pEmpresa, int pEmpleado)
         {
@@ -789,7 +790,7 @@ namespace WELVAVEX.ControlBusiness
             WELVAVEX.Planillas.TAutogestion loCatalogo = new Planillas.TAutogestion(_Transaccion.Conexion);
             WELVAVEX.Planillas.TAutogestionJefe loAutogestionJefe = new Planillas.TAutogestionJefe(_Transaccion.Conexion);
 
-            TSeguridad loLogin = new TSeguridad();
+            WELVAVEX.ControlBussness.TSeguridad loLogin = new WELVAVEX.ControlBussness.TSeguridad();
 
             loCatalogo.ListKey(Convert.ToInt32(pGestion_id), "AGE");
             List<TRegAutogestionAprobaciones> lRegistros = new List<TRegAutogestionAprobaciones>();

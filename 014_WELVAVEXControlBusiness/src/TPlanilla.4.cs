@@ -47,7 +47,7 @@ namespace WELVAVEX.ControlBusiness
                     var listaAprobaciones = _Autogestion.ListAprobaciones(Gestion_Id);
 
                     TParamAutogestion _ParamAutogestion = new TParamAutogestion(_Transaccion.Conexion);
-                    TSeguridad _Seguridad = new TSeguridad();
+                    WELVAVEX.ControlBussness.TSeguridad _Seguridad = new WELVAVEX.ControlBussness.TSeguridad();
                     if (_ParamAutogestion.MsgError == "")
                     {
 
@@ -255,7 +255,7 @@ namespace WELVAVEX.ControlBusiness
 
                 // The pending balance is recorded on the action only for active employees. For
                 // example, DiasVac 10 minus DiasAAplicar 3 stores 7.
-                if (_Empleado.cols.estado == "A")
+                if (_Empleado.cols.Estado == "A")
                     _AccionPeriodicoEncabezado.Cols.CantPendienteVac = (double)(_Empleado.cols.DiasVac - _AccionPeriodicoEncabezado.Cols.DiasAAplicar);
 
                 // The employee's vacation balance is reduced whatever the employee's state. It is

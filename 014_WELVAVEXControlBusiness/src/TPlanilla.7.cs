@@ -30,7 +30,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _CentroCosto = new TCentroCosto(_Transaccion.Conexion);
                     _CentroCosto.Cols.Empresa = pEmpresa;
-                    _CentroCosto.Cols.ID = pCentroC;
+                    _CentroCosto.Cols.ID = pCentroC.ToString();
                     _CentroCosto.Cols.Cuenta = pCuenta;
                     if (_CentroCosto.ListKey_CXCC())
                     {
@@ -236,7 +236,7 @@ namespace WELVAVEX.ControlBusiness
                 if (ValidarConexion(pConexion))
                 {
                     _CentroCosto = new TCentroCosto(_Transaccion.Conexion);
-                    _CentroCosto.Cols.ID = pID;
+                    _CentroCosto.Cols.ID = pID.ToString();
                     _CentroCosto.Cols.Empresa = pEmpresa;
                     if (!_CentroCosto.Eliminar())
                     {

@@ -85,7 +85,7 @@ namespace WELVAVEX.ControlBusiness
         private TSalarioActual _SalarioActual;
         private TSicere _Sicere;
         private TSubTiposCuentas _SubTiposCuentas;
-        private TRH _TRH;
+        private WELVAVEX.RH.TRH _TRH;
         private TTablaLiquidacion _TablaLiquidacion;
         private TTipoAsientos _Asientos;
         private TTipoHoraConst _TipoHoraConst;

@@ -891,7 +891,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _CentroCosto = new WELVAVEX.Contabilidad.TCentroCosto(_Transaccion.Conexion);
                     _CentroCosto.Cols.Empresa = pEmpresa;
-                    _CentroCosto.Cols.ID = pId;
+                    _CentroCosto.Cols.ID = pId.ToString();
                     if (_CentroCosto.ListKey())
                     {
                         _RegCentroCosto = _CentroCosto.Cols;

@@ -678,7 +678,7 @@ namespace WELVAVEX.ControlBusiness
                                 vMensaje = _Empleado.MsgError;
                             }
 
-                            _TRH = new TRH(pTransaccion.Conexion);
+                            _TRH = new WELVAVEX.RH.TRH(pTransaccion.Conexion);
                             if (!_TRH.AnularVacaciones(pAccionPersonal.Empresa, pAccionPersonal.Empleado_id, pAccionPersonal.Numero,DateTime.Now,DateTime.Now, "N"))
                             {
                                 vMensaje = _TRH.MsgError;

@@ -385,7 +385,7 @@ namespace WELVAVEX.ControlBusiness
                         Comentario = pParam.Descripcion,
                         Estado = "A",
                         TipoAccionInformativa = 0,
-                        Usuario_Modifica = pParam.Usuario
+                        Usuario_Modifica = pParam.Usuario.ToString()
                     };
 
                     _AccionPer      = new TAccionPersonal(_Transaccion.Conexion);
@@ -405,7 +405,7 @@ namespace WELVAVEX.ControlBusiness
                         Numero = _AccionPer.cols.Numero,
                         PuestoAnterior = pPuestoAnt,
                         PuestoActual = pPuestoAct,
-                        Usuario_Modifica = pParam.Usuario
+                        Usuario_Modifica = pParam.Usuario.ToString()
                     };
 
                     _CambioPuesto.Cols = pCam;
@@ -415,7 +415,7 @@ namespace WELVAVEX.ControlBusiness
                         return Resp = _CambioPuesto.MsgError;
                     }
 
-                    pEmpleado.Usuario_Modifica = pParam.Usuario;
+                    pEmpleado.Usuario_Modifica = pParam.Usuario.ToString();
                     pEmpleado.Puesto = pPuestoAct;
                     _Empleado.cols = pEmpleado;
                     if (!_Empleado.ActualizarPuesto())

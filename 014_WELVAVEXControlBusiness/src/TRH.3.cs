@@ -80,7 +80,7 @@ namespace WELVAVEX.ControlBusiness
                                     _registroEmpleado = _empleado.ColsList.Where(x => x.Empleado == registro.Empleado).FirstOrDefault();
 
                                     /*Unicamente se toman los registros con estado activo */
-                                    if (_registroEmpleado != null && _registroEmpleado.estado == "A")
+                                    if (_registroEmpleado != null && _registroEmpleado.Estado == "A")
                                     {
                                         _regTipoJornada = _tiposjornadaList.Where(x => x.Id == _registroEmpleado.TipoJornada).FirstOrDefault();
 
@@ -489,7 +489,7 @@ namespace WELVAVEX.ControlBusiness
                         _reg.Comentario = pParam.Descripcion;
                         _reg.Estado = "A";
                         _reg.TipoAccionInformativa = 0;
-                        _reg.Usuario_Modifica = pParam.Usuario;
+                        _reg.Usuario_Modifica = pParam.Usuario.ToString();
 
                         _AccionPer = new TAccionPersonal(_Transaccion.Conexion);
                         _AccionPer.cols = _reg;
@@ -513,7 +513,7 @@ namespace WELVAVEX.ControlBusiness
                         // salary is the same single value for every employee in the batch.
                         cats.SalarioAnterior = k.SalarioBase;
                         cats.SalarioActual = pSalarioActual;
-                        cats.Usuario_Modifica = pParam.Usuario;
+                        cats.Usuario_Modifica = pParam.Usuario.ToString();
 
                         _CategoriasAP.Cols = cats;
                         if (!_CategoriasAP.Guardar())
@@ -522,7 +522,7 @@ namespace WELVAVEX.ControlBusiness
                             return _Return = _CategoriasAP.MsgError;
                         }
 
-                        k.Usuario_Modifica = pParam.Usuario;
+                        k.Usuario_Modifica = pParam.Usuario.ToString();
                         k.Categoria = pCategoriaDestino;
                         _Empleado.cols = k;
                         // The category is changed last, so a failed change-record save leaves the

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Planillas;
 using WELVAVEX.RH;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Seguridad;
 using WELVAVEX.Mensajes;
 

@@ -5,8 +5,7 @@ using System.Data;
 
 using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
-using WELVAVEX.AccesoTablas.Consulta;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Seguridad;
 using WELVAVEX.Mensajes;
 using WELVAVEX.Planillas;
@@ -261,7 +260,7 @@ namespace WELVAVEX.ControlBusiness
 
                     // Only employees whose estado is "A" can be pre-settled or settled. Any other
                     // state rolls back before anything is changed.
-                    if (_Empleado.cols.estado != "A")
+                    if (_Empleado.cols.Estado != "A")
                     {
                         _Transaccion.RollBack();
                         _Result ="Empleado no está activo";

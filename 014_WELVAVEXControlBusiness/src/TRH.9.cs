@@ -1,4 +1,4 @@
-using Bancos;
+using WELVAVEX.Bancos;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.ActivosFijos;
 using WELVAVEX.Contabilidad;
@@ -6,7 +6,7 @@ using WELVAVEX.CuentasPorCobrar;
 using WELVAVEX.CuentasPorPagar;
 using WELVAVEX.Generales;
 using WELVAVEX.Operacion;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Planillas;
 using WELVAVEX.RH;
 using WELVAVEX.Reportes;

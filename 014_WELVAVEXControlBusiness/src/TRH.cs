@@ -2,7 +2,7 @@ using WELVAVEX.AccesoTablas;
 using WELVAVEX.Bancos;
 using WELVAVEX.Generales;
 using WELVAVEX.Mensajes;
-using WELVAVEX.Parametros;
+using Welvavex.Parametros;
 using WELVAVEX.Planillas;
 using WELVAVEX.RH;
 using System;

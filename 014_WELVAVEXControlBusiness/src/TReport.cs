@@ -48,7 +48,7 @@ namespace WELVAVEX.ControlBusiness
 
                         row["Reporte"] = pParametros.Tipo.ToString();
                         row["MensajeError"] = vRepo.Msg_error;
-                        row["Consulta"] = vRepo.SQL;
+                        row["Consulta"] = vRepo.Sql;
 
                         dsError.Tables[0].Rows.Add(row);
 
@@ -84,9 +84,9 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
-                vDescrip.Cols = pDatos;
+                vDescrip.Col = pDatos;
 
-                if (!vDescrip.Guardar()) { vMsg = vDescrip.MsgError; }
+                if (!vDescrip.Insert()) { vMsg = vDescrip.MsgError; }
 
 
             }
@@ -108,9 +108,9 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
-                vDescrip.Cols = pDatos;
+                vDescrip.Col = pDatos;
 
-                if (!vDescrip.Modificar()) { vMsg = vDescrip.MsgError; }
+                if (!vDescrip.Modify()) { vMsg = vDescrip.MsgError; }
 
 
             }
@@ -136,9 +136,9 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
-                vDescrip.Cols.Report_ID = pReport_ID;
+                vDescrip.Col.Report_ID = pReport_ID;
 
-                if (!vDescrip.Eliminar()) { vMsg = vDescrip.MsgError; }
+                if (!vDescrip.Remove()) { vMsg = vDescrip.MsgError; }
 
 
             }
@@ -164,9 +164,9 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
-                vDescrip.Cols.Report_ID = pReport_ID;
+                vDescrip.Col.Report_ID = pReport_ID;
 
-                if (vDescrip.ListKey()) { vDescripcion = vDescrip.Cols; }
+                if (vDescrip.ListKey()) { vDescripcion = vDescrip.Col; }
 
 
             }
@@ -190,7 +190,7 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
-                if (vDescrip.Listar(pParam)) { vDataSet = vDescrip._Data; } else { vDataSet = GenereDSError(vDescrip.MsgError); }
+                if (vDescrip.List(pParam)) { vDataSet = vDescrip.Data; } else { vDataSet = GenereDSError(vDescrip.MsgError); }
 
 
             }
@@ -210,7 +210,7 @@ namespace WELVAVEX.ControlBusiness
 
         /// <summary>
         /// Returns null when the key is rejected or the log query fails; otherwise it returns the
-        /// log's _Data set.
+        /// log's Data set.
         /// </summary>
         public DataSet Bitacora_Obtener_Registro_X_Fecha(string pConexion, TParamRep pParametros)
         {
@@ -221,14 +221,12 @@ namespace WELVAVEX.ControlBusiness
 
             if (ValidarConexion(pConexion))
             {
-                // global:: selects the TBitacoraEjecucion in the global namespace instead of any
-                // type of that name under WELVAVEX.
-                global::TBitacoraEjecucion vBitacora = new global::TBitacoraEjecucion(_Transaccion.Conexion);
+                WELVAVEX.Reportes.TBitacoraEjecucion vBitacora = new WELVAVEX.Reportes.TBitacoraEjecucion(_Transaccion.Conexion);
 
 
                 if (vBitacora.Obtener_Registro_X_Fecha(pParametros))
                 {
-                    vResult = vBitacora._Data; 
+                    vResult = vBitacora.Data; 
                 }
 
             }

@@ -201,14 +201,14 @@ Partial Public Class TFactura
                 ' IIf evaluates both of its arguments, so the default is built even when the row
                 ' holds a value. These exemption lines are not wrapped in a Try, so each column
                 ' must exist in the row.
-                .Into("Factura_Exonera_Tipo", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Tipo")), New TValue("00"), rowE("Factura_Exonera_Tipo"))))
-                .Into("Factura_Exonera_NumDoc", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_NumDoc")), New TValue(""), rowE("Factura_Exonera_NumDoc"))))
-                .Into("Factura_Exonera_Nombre", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Nombre")), New TValue(""), rowE("Factura_Exonera_Nombre"))))
-                ' A null exemption date falls back to a TField named "GetDate" rather than to a
-                ' literal value.
-                .Into("Factura_Exonera_Fecha", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Fecha")), New TField("", "GetDate"), rowE("Factura_Exonera_Fecha"))))
-                .Into("Factura_Exonera_Porcentaje", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Porcentaje")), New TValue(0), rowE("Factura_Exonera_Porcentaje"))))
-                .Into("Factura_Exonera_Registro_Doc", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Registro_Doc")), New TValue(""), rowE("Factura_Exonera_Registro_Doc"))))
+                .Into("Factura_Exonera_Tipo", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Tipo")), "00", rowE("Factura_Exonera_Tipo"))))
+                .Into("Factura_Exonera_NumDoc", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_NumDoc")), "", rowE("Factura_Exonera_NumDoc"))))
+                .Into("Factura_Exonera_Nombre", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Nombre")), "", rowE("Factura_Exonera_Nombre"))))
+                ' A null exemption date falls back to the server's GetDate() rather than to a literal
+                ' value.
+                .Into("Factura_Exonera_Fecha", IIf(IsDBNull(rowE("Factura_Exonera_Fecha")), New TField("", "GetDate()"), New TValue(rowE("Factura_Exonera_Fecha"))))
+                .Into("Factura_Exonera_Porcentaje", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Porcentaje")), 0, rowE("Factura_Exonera_Porcentaje"))))
+                .Into("Factura_Exonera_Registro_Doc", New TValue(IIf(IsDBNull(rowE("Factura_Exonera_Registro_Doc")), "", rowE("Factura_Exonera_Registro_Doc"))))
                 Try
                     .Into("Guid", New TValue(rowE("Guid")))
                 Catch ex As Exception

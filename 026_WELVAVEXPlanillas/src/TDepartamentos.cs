@@ -264,6 +264,24 @@ namespace WELVAVEX.Planillas
             }
         }
 
+        /// <summary>
+        /// The departments of area Cols.Area of company Cols.Empresa as the fixed-assets pages
+        /// (part 014) show them; empty when there are none.
+        /// </summary>
+        public List<TREG_DepartamentoActivo> Lista_Web()
+        {
+            List<TREG_DepartamentoActivo> lista = new List<TREG_DepartamentoActivo>();
+            ParamFilter param = new ParamFilter();
+            param.Empresa = Cols.Empresa;
+            param.Area = Cols.Area;
+            if (Listar(param))
+            {
+                foreach (TRegDepartamentos item in ColsList)
+                    lista.Add(new TREG_DepartamentoActivo { Empresa = item.Empresa, Area = item.Area, Id = item.Id, Descripcion = item.Descripcion });
+            }
+            return lista;
+        }
+
         private void Record_Load_List()
         {
             foreach (DataRow item in this._Data.Tables[0].Rows)

@@ -154,6 +154,9 @@ namespace WELVAVEX.Planillas
                 // Bulletins are per company only; the employee number is ignored for this type.
                 case TipoCargaArchivo.Boletin:
                     return Convert.ToString(pEmpresa) + "\\" + "Boletin Autogestion" + "\\" + pNombreArchivo;
+                // The self-service image of the company: its stored path is used as is.
+                case TipoCargaArchivo.ImagenParam:
+                    return pNombreArchivo;
                 // An unknown type yields an empty route, so the file would be written or read
                 // directly under the root folder name with a trailing separator.
                 default:

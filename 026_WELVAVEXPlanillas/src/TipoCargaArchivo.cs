@@ -14,7 +14,8 @@ namespace WELVAVEX.Planillas
 		AccionesPersonal,
 		EmbargoYPensiones,
 		DocumentosXEmpleado,
-		Boletin
+		Boletin,
+		ImagenParam
 	}
 
 }

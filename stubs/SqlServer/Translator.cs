@@ -294,6 +294,16 @@ static class Translator
             }
             t.Insert(end, Raw(" LIMIT " + limit + " "));
         }
+        // ORDER BY of a UNION: SQL Server takes A.col for an output column, PostgreSQL only col
+        for (int i = 0, depth = 0, union = -1; i < t.Count; i++)
+        {
+            if (t[i].IsSym("(")) depth++;
+            else if (t[i].IsSym(")")) depth--;
+            else if (depth == 0 && t[i].IsAny("union", "except", "intersect")) union = i;
+            else if (depth == 0 && union >= 0 && t[i].Is("order") && NextTok(t, i).Is("by"))
+                for (int j = t.Count - 1; j > i; j--)
+                    if (t[j].IsSym(".") && t[j - 1].Kind is K.Word or K.Quoted && j + 1 < t.Count && t[j + 1].Kind is K.Word or K.Quoted) Remove(t, j - 1, j);
+        }
         int firstWord = Next(t, -1);
         if (firstWord >= 0 && t[firstWord].Is("insert") && !NextTok(t, firstWord).Is("into")) t.Insert(firstWord + 1, Raw(" INTO"));
         if (firstWord >= 0 && t[firstWord].Is("delete") && !NextTok(t, firstWord).Is("from")) t.Insert(firstWord + 1, Raw(" FROM"));

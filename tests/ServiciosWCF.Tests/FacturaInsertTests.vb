@@ -1,0 +1,86 @@
+Imports System.Data.SqlClient
+Imports Xunit
+Imports ServiciosWCF
+
+''' <summary>
+''' Create invoice (WCFFacturacion.Factura_Insert → 020 TFactura.Insert) through the service as the
+''' site creates it, with a token from the seeded login. Company 23500 is this test's own.
+''' </summary>
+Public Class FacturaInsertTests
+    Implements IClassFixture(Of RegistroFacturacion)
+
+    Private Shared Function Token() As String
+        Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+    End Function
+
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(RegistroMaestro.Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    ' A one-row table as the point of sale sends it: the columns named in pCeros hold 0, those in
+    ' pTextos hold "", then pairs of column name and value.
+    Private Shared Function Tabla(pNombre As String, pCeros As String, pTextos As String, ParamArray pPares() As Object) As DataTable
+        Dim vValores As New List(Of Object)(pPares)
+        For Each vColumna In pCeros.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+            vValores.AddRange({vColumna, 0})
+        Next
+        For Each vColumna In pTextos.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+            vValores.AddRange({vColumna, ""})
+        Next
+        Dim vTabla As New DataTable(pNombre)
+        For i As Integer = 0 To vValores.Count - 1 Step 2
+            vTabla.Columns.Add(CStr(vValores(i)), vValores(i + 1).GetType())
+        Next
+        vTabla.Rows.Add(Enumerable.Range(0, vValores.Count \ 2).Select(Function(i) vValores(2 * i + 1)).ToArray())
+        Return vTabla
+    End Function
+
+    ' Create invoice: a cash sale of one line is saved with its header, line and payment, and the
+    ' line's quantity leaves stock through the inventory queue.
+    <Fact>
+    Public Sub FacturaInsert_GuardaEncabezadoLineaPagoYSalidaDeInventario()
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = 23500")
+        Next
+        Dim vLlave As Object() = {"Emp_Id", 23500, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", 77L}
+        Dim vFecha As New Date(2031, 7, 1)
+        Dim vDatos As New DataSet()
+        vDatos.Tables.Add(Tabla("Encabezado", "SubDoc_id Cliente_Plazo Cliente_Precio Afiliado_Id Operacion_id Vendedor_Id Puntos Costo Costo_Dolar " &
+            "Exento Exento_Bruto Gravado_Bruto Servicios Descuento Redondeo Gasto Total_Sin_Redondeo Porcentaje_Descuento_Global OnLine FP_Tarjeta " &
+            "FP_Cheque FP_Monedero FP_NotaCredito FP_Puntos FP_CoPago FP_Cupon FP_Apartado Apartado_Id Factura_Cedi PreFactura_id Factura_Cambio_Efectivo " &
+            "Factura_Numero Resolucion_Doc_Inicio Resolucion_Doc_Final Descuento_FP Descuento_Tarjeta_FP Factura_Num_Contingencia Saldo",
+            "Factura_Cliente_Telefono Cliente_Direccion Cliente_Cedula Cliente_DUI Afiliado Afiliado_CodigoInterno Afiliado_Parentesco Usuario Vendedor " &
+            "Nota_Pie Nota_Encabezado Cliente_Telefono Cliente_Registro CF_Tarjeta_Id Unidad_Simbolo Serie_id Resolucion_id Resolucion_Tipo_Comprobante_FE " &
+            "Identificacion_Id Identificacion_Nombre Identificacion_Direccion Identificacion_Correo Factura_Numero_CAI MonederoTarj_id",
+            vLlave.Concat({"Tipo_Id", 1, "Bodega_Id", 3, "Cliente_Id", 9L, "Cliente", "Cliente 23500", "Cierre_id", 4, "Usuario_Id", 1, "Fecha", vFecha,
+            "Resolucion_Fecha", vFecha, "Resolucion_Fec_Vencimiento", vFecha, "Articulos", 2.0, "Gravado", 100.0,
+            "Subtotal", 100.0, "Impuesto", 13.0, "Total", 113.0, "FP_Efectivo", 113.0, "Factura_Origen", "PV", "Estado", "A"}).ToArray()))
+        vDatos.Tables.Add(Tabla("Detalle", "Saldo Costo_Unitario Descuento_Monto Descuento_Porc Gasto_Monto Puntaje Regalo Costo_Unitario_Dolar Tipo_Cambio " &
+            "Tiene_Serie Peso_Total Costo_Fact Precio_Original Desc_Financiero_Porc Desc_Financiero_Monto PV_Alerta_Id", "Articulo_Nombre Unidad_Simbolo",
+            vLlave.Concat({"Articulo_Id", "A-23500", "Bodega_Id", 3, "Cantidad", 2.0, "Precio_Unitario", 50.0, "Impuesto_Monto", 13.0, "Impuesto_Porc", 13.0,
+            "Total", 113.0}).ToArray()))
+        vDatos.Tables.Add(Tabla("FormaPago", "Moneda_Id Banco_Id Tarjeta_id Total_Moneda Total_Tipo_Cambio Suc_Ref Caj_Ref Fac_Ref Pago_Cupon_Automatico " &
+            "Cierre_Id Autorizador_Id Tarjeta_Impuesto", "Numero Descripcion Aprovacion MonederoTarj_Id Pago_Fecha_Vencimiento",
+            "Emp_Id", 23500, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Ticket_Id", 77L, "Tipo_Id", 1, "Total", 113.0))
+
+        ' A sale without tax exemption: its exemption fields come empty.
+        For Each vColumna In {"Factura_Exonera_Tipo", "Factura_Exonera_NumDoc", "Factura_Exonera_Nombre", "Factura_Exonera_Fecha", "Factura_Exonera_Porcentaje", "Factura_Exonera_Registro_Doc"}
+            vDatos.Tables("Encabezado").Columns.Add(vColumna)
+        Next
+
+        Dim vRespuesta = New WCFFacturacion().Factura_Insert(Token(), vDatos)
+        Assert.True(vRespuesta = "", vRespuesta)
+
+        Assert.Equal(113.0, CDbl(Escalar("Select Factura_Total From Ticket_Encabezado Where Emp_Id = 23500 And Factura_Id = 77")))
+        Assert.Equal(50.0, CDbl(Escalar("Select Detalle_Precio_Unitario From Ticket_Detalle Where Emp_Id = 23500 And Factura_Id = 77 And Detalle_Id = 1")))
+        Assert.Equal(113.0, CDbl(Escalar("Select Pago_Total From Ticket_Forma_Pago Where Emp_Id = 23500 And Ticket_Id = 77")))
+        Assert.Equal(-2.0, CDbl(Escalar("Select Cola_Cantidad From INV_Cola_Existencias Where Emp_Id = 23500 And Articulo_Id = 'A-23500'")))
+    End Sub
+End Class
