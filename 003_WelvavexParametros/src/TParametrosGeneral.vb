@@ -736,10 +736,13 @@ Public Class TParametrosGeneral
                                     Case TTipoInterfaz.SAP_Interfaz.ToString : _Param.Interfaz_Financiera = TTipoInterfaz.SAP_Interfaz
                                     Case TTipoInterfaz.SAP_DI.ToString : _Param.Interfaz_Financiera = TTipoInterfaz.SAP_DI
                                     Case TTipoInterfaz.Saint.ToString : _Param.Interfaz_Financiera = TTipoInterfaz.Saint
-                                    ' An unreadable interface value reads as Ninguna instead of
-                                    ' raising an error, so Load still succeeds.
+                                    ' Any other member name (Automatica, ASIENTOS_ALEGRA,
+                                    ' SAP_BUSINESS_ONE, ...) reads as that member. Text that is no
+                                    ' member name reads as Ninguna instead of raising an error, so
+                                    ' Load still succeeds.
                                     Case Else
-                                        _Param.Interfaz_Financiera = TTipoInterfaz.Ninguna
+                                        Dim Interfaz As TTipoInterfaz
+                                        _Param.Interfaz_Financiera = If([Enum].TryParse(CStr(R("Parametro_Valor")), Interfaz) AndAlso [Enum].IsDefined(GetType(TTipoInterfaz), CStr(R("Parametro_Valor"))), Interfaz, TTipoInterfaz.Ninguna)
                                 End Select
                             Case pg_AsientosDepositoSAPNeteados
                                 _Param.DepositosNeteadosSAP = IIf(R("Parametro_Valor") = Valor_Boolean_True, True, False)

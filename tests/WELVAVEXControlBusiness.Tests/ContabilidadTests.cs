@@ -1,17 +1,20 @@
 using System;
 using System.Collections.Generic;
+using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
 using Xunit;
 
 namespace WELVAVEX.ControlBusiness.Tests
 {
-    /// <summary>Jobs of the accounting façade (TContabilidad); companies 14200-14299.</summary>
+    /// <summary>Jobs of the accounting façade (TContabilidad); companies 14200-14299 and 14600-14699.</summary>
     public class ContabilidadTests : IClassFixture<Registro>
     {
         readonly string _Llave;
         // Each run works with companies and numbers of its own, so rows of earlier runs don't overlap.
         readonly int _Empresa = 14200 + (int)(DateTime.Now.Ticks % 100);
         readonly int _Numero = (int)(DateTime.Now.Ticks % 100000) + 1;
+        // A company (Empresas row) of its own for each test of the posting, closing and planning jobs.
+        readonly int _Compania = 14600 + (int)(DateTime.Now.Ticks % 20) * 5;
 
         public ContabilidadTests(Registro pRegistro)
         {
@@ -71,6 +74,134 @@ namespace WELVAVEX.ControlBusiness.Tests
         public void Asiento_GuardarConLlaveInvalidaNoGuarda()
         {
             Assert.Equal("Conexión inválida", new TContabilidad().Asiento_Guardar("llave-falsa", new TRegAsientoEncabezado { Empresa = _Empresa }));
+        }
+    
+        [Fact]
+        public void AplicarAsiento_LlevaElAsientoAlSaldoDelMesYReversarLoDesaplica()
+        {
+            int empresa = _Compania;
+            Empresa(empresa, new DateTime(2024, 3, 1));
+            Cuenta(empresa, 1, "1");
+            Cuenta(empresa, 2, "2");
+            var fecha = new DateTime(2024, 3, 10);
+            string id = new TContabilidad().EncabezadoAsiento_Guardar(_Llave,
+                new TRegEncabezadoAsiento { empresa = empresa, Tipo = 1, Numero = 1, Fecha = fecha, Estado = 2, Debitos = 100, Creditos = 100 },
+                new List<TRegDetalleAsiento>
+                {
+                    new TRegDetalleAsiento { Linea = 1, Cuenta = 1, Debe = 100 },
+                    new TRegDetalleAsiento { Linea = 2, Cuenta = 2, Haber = 100, Credito = true }
+                });
+            int asiento = int.Parse(id);
+
+            Assert.Equal("", new TContabilidad().AplicarAsiento(_Llave, empresa, asiento, true, false, false, fecha, 0, 0, 0, "admin"));
+            Assert.Equal(100m, new TContabilidad().Catalogo_Consulta(_Llave, empresa, 1).Saldo_03);
+            Assert.Equal(-100m, new TContabilidad().Catalogo_Consulta(_Llave, empresa, 2).Saldo_03);
+            Assert.Equal(3, new TContabilidad().EncabezadoAsiento_Consulta(_Llave, new ParamFilter { Empresa = empresa, Id = asiento }).Estado);
+
+            Assert.Equal("", new TContabilidad().ReversarAsiento(_Llave, empresa, asiento, true, fecha, "admin"));
+            Assert.Equal(0m, new TContabilidad().Catalogo_Consulta(_Llave, empresa, 1).Saldo_03);
+            Assert.Equal(2, new TContabilidad().EncabezadoAsiento_Consulta(_Llave, new ParamFilter { Empresa = empresa, Id = asiento }).Estado);
+        }
+
+        [Fact]
+        public void Contabilidad_CerrarMes_EsperaLaInterfazYLosAsientosDelMesYAvanzaElPeriodo()
+        {
+            int empresa = _Compania + 1;
+            var marzo = new DateTime(2024, 3, 1);
+            Empresa(empresa, marzo);
+            var interfaz = new TRegInterfazAuxiliares { Empresa = empresa, Tipo = 1, Fecha = new DateTime(2024, 3, 20), Descripcion = "Planilla", Terminado = false };
+            interfaz.ID = int.Parse(new TContabilidad().InterfazAuxiliares_Guardar(_Llave, interfaz));
+
+            Assert.StartsWith("Aún hay asientos en la interfaz", new TContabilidad().Contabilidad_CerrarMes(_Llave, empresa, "admin"));
+            interfaz.Terminado = true;
+            new TContabilidad().InterfazAuxiliares_ModificarTerminado(_Llave, interfaz);
+            Assert.Equal("", new TContabilidad().Contabilidad_CerrarMes(_Llave, empresa, "admin"));
+            Assert.Equal("admin", new TContabilidad().MesesCerrados_Consulta(_Llave, empresa, marzo).Usuario);
+
+            // The working month is now April: an entry of April not applied stops its close.
+            new TContabilidad().EncabezadoAsiento_Guardar(_Llave, new TRegEncabezadoAsiento { empresa = empresa, Tipo = 1, Numero = 1, Fecha = new DateTime(2024, 4, 5), Estado = 1 },
+                                                          new List<TRegDetalleAsiento>());
+            Assert.StartsWith("Aún hay asientos sin aplicar", new TContabilidad().Contabilidad_CerrarMes(_Llave, empresa, "admin"));
+        }
+
+        [Fact]
+        public void Catalogo_GuardarCuelgaLaSubcuentaDeSuPadre()
+        {
+            int empresa = _Compania + 2;
+            Empresa(empresa, new DateTime(2024, 3, 1));
+            Assert.Empty(new TContabilidad().Catalogo_Guardar(_Llave, new TRegCatalogo { Empresa = empresa, ID = 5, Cuenta = "1", Nombre = "Activo" }, ""));
+            Assert.Empty(new TContabilidad().Catalogo_Guardar(_Llave, new TRegCatalogo { Empresa = empresa, ID = 6, IdPadre = 5, Cuenta = "01", Nombre = "Caja" }, ""));
+
+            var hija = new TContabilidad().Catalogo_Consulta(_Llave, empresa, 6);
+            Assert.Equal("1-01", hija.Cuenta);
+            Assert.Equal(2, hija.Nivel);
+            Assert.Equal("000005", hija.Padres);
+        }
+
+        [Fact]
+        public void Presupuesto_GuardarYConsultarLosMontosDeLaCuentaYCentro()
+        {
+            int empresa = _Compania + 3;
+            Assert.Equal("40", new TContabilidad().Presupuesto_Guardar(_Llave, new TRegPresupuesto { Empresa = empresa, Cuenta = 40, Centro_Costo = 7, Saldo_05 = 1500 }));
+
+            Assert.Equal(1500m, new TContabilidad().Presupuesto_Consulta(_Llave, empresa, 40, 7).Saldo_05);
+            Assert.Equal(0m, new TContabilidad().Presupuesto_Consulta(_Llave, empresa, 40, 8).Saldo_05);
+        }
+
+        [Fact]
+        public void EncaPlantillas_LaRecurrenteSeOfreceHastaUsarseEnElMes()
+        {
+            int empresa = _Compania + 4;
+            var plantilla = new TRegEncaPlantillas { Empresa = empresa, Nombre = "Alquiler", Recurrencia = true, FechaIni = new DateTime(2024, 1, 1) };
+            plantilla.ID = int.Parse(new TContabilidad().EncaPlantillas_Guardar(_Llave, plantilla, new List<TRegDetallePlantillas>
+            {
+                new TRegDetallePlantillas { Linea = 1, Cuenta = 10, Debito = 800 },
+                new TRegDetallePlantillas { Linea = 2, Cuenta = 20, Credito = 800 }
+            }));
+            var marzo = new DateTime(2024, 3, 1);
+
+            Assert.Contains(new TContabilidad().EncaPlantillas_ListarPlantillasRecurentesNoUsadas(_Llave, empresa, marzo), x => x.ID == plantilla.ID);
+            Assert.Equal(2, new TContabilidad().DetallePlantillas_Listar(_Llave, plantilla.ID).Count);
+            plantilla.FechaAct = new DateTime(2024, 3, 15);
+            Assert.Equal("", new TContabilidad().EncaPlantillas_ModificarFechaAct(_Llave, plantilla));
+            Assert.DoesNotContain(new TContabilidad().EncaPlantillas_ListarPlantillasRecurentesNoUsadas(_Llave, empresa, marzo), x => x.ID == plantilla.ID);
+        }
+
+        /// <summary>A company whose working month is pPeriodo and whose fiscal year starts in January.</summary>
+        static void Empresa(int pEmpresa, DateTime pPeriodo)
+        {
+            TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            TDelete borrar = new TDelete(t.Conexion);
+            borrar.Table = "Empresas";
+            borrar.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+            Assert.True(borrar.Execute(), borrar.MSG_Error);
+            TInsert smt = new TInsert(t.Conexion);
+            smt.Table = "Empresas";
+            smt.Into("ID", new TValue(pEmpresa));
+            smt.Into("Nombre", new TValue("Empresa " + pEmpresa));
+            smt.Into("Periodo", new TValue(pPeriodo));
+            smt.Into("InicioPeriodo", new TValue(new DateTime(pPeriodo.Year, 1, 1)));
+            smt.Into("UtilizaCentroCosto", new TValue(true));
+            Assert.True(smt.Execute(), smt.MSG_Error);
+            t.Conexion.Close();
+        }
+
+        /// <summary>An account of the catalogue with no balance.</summary>
+        static void Cuenta(int pEmpresa, int pId, string pCuenta)
+        {
+            TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            TInsert smt = new TInsert(t.Conexion);
+            smt.Table = "Catalogo";
+            smt.Into("Empresa", new TValue(pEmpresa));
+            smt.Into("ID", new TValue(pId));
+            smt.Into("Cuenta", new TValue(pCuenta));
+            smt.Into("Nombre", new TValue("Cuenta " + pCuenta));
+            smt.Into("Padres", new TValue(""));
+            smt.Into("Nivel", new TValue(1));
+            for (int mes = 0; mes <= 12; mes++)
+                smt.Into("Saldo_" + mes.ToString("00"), new TValue(0m));
+            Assert.True(smt.Execute(), smt.MSG_Error);
+            t.Conexion.Close();
         }
     }
 }

@@ -14,6 +14,14 @@ namespace WELVAVEX.Contabilidad
     {
         public TCatalogo(Acceso_Generico pConexion) : base(pConexion, "Catalogo", "Empresa", "ID") { }
 
+        /// <summary>The row's columns; ColumnaNombre and Total are worked out by ListarTablaSaldos.</summary>
+        static TCatalogo()
+        {
+            CamposTabla = new[] { "Empresa", "ID", "Cuenta", "Nombre", "Padres", "Tipo", "Nivel", "Saldo_00", "Saldo_01", "Saldo_02", "Saldo_03",
+                                  "Saldo_04", "Saldo_05", "Saldo_06", "Saldo_07", "Saldo_08", "Saldo_09", "Saldo_10", "Saldo_11", "Saldo_12",
+                                  "Estado", "Fecha_Actualizacion", "CuentaSAP", "Usuario_Modifica", "Usuario_Fecha_Actualiza" };
+        }
+
         /// <summary>Loads the account by company and code (Cols.Cuenta).</summary>
         public bool ListKeyCuenta()
         {

@@ -10,6 +10,14 @@ namespace WELVAVEX.Contabilidad
     {
         public TEncaPlantillas(Acceso_Generico pConexion) : base(pConexion, "CB_EncaPlantillas", "ID") { }
 
+        /// <summary>Saves the template under the next free ID when Cols.ID is 0.</summary>
+        public override bool Guardar()
+        {
+            if (Cols.ID == 0)
+                Cols.ID = Siguiente("ID");
+            return base.Guardar();
+        }
+
         public bool EncaPlantillas_Listar(ParamFilter pParam)
         {
             return Listar(pParam);

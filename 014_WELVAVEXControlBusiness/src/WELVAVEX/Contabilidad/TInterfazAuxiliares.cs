@@ -10,6 +10,14 @@ namespace WELVAVEX.Contabilidad
     {
         public TInterfazAuxiliares(Acceso_Generico pConexion) : base(pConexion, "CB_InterfazAuxiliares", "Empresa", "ID") { }
 
+        /// <summary>Saves the entry under the company's next free ID when Cols.ID is 0.</summary>
+        public override bool Guardar()
+        {
+            if (Cols.ID == 0)
+                Cols.ID = Siguiente("ID", "Empresa");
+            return base.Guardar();
+        }
+
         public bool ModificarTerminado()
         {
             return Actualizar("ModificarTerminado", "Terminado");

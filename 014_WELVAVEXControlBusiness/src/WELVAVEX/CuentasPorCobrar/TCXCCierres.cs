@@ -7,7 +7,7 @@ namespace WELVAVEX.CuentasPorCobrar
     /// <summary>Rows of CXC_Cierres, one TRegCXCCierres each.</summary>
     public partial class TCXCCierres : TTablaRegistros<TRegCXCCierres>
     {
-        public TCXCCierres(Acceso_Generico pConexion) : base(pConexion, "CXC_Cierres", "Empresa", "Tipo") { }
+        public TCXCCierres(Acceso_Generico pConexion) : base(pConexion, "CXC_Cierres", "Empresa", "Fecha", "Tipo") { }
 
         /// <summary>Leaves in Cols.Fecha the latest closing date of Cols.Tipo for Cols.Empresa (1900-01-01 when none).</summary>
         public void ObtenerUltimaFechaCierre()

@@ -6,7 +6,7 @@ namespace WELVAVEX.CuentasPorPagar
     /// <summary>Rows of CXP_Cierres, one TRegCXPCierres each.</summary>
     public partial class TCXPCierres : TTablaRegistros<TRegCXPCierres>
     {
-        public TCXPCierres(Acceso_Generico pConexion) : base(pConexion, "CXP_Cierres", "Empresa", "Tipo") { }
+        public TCXPCierres(Acceso_Generico pConexion) : base(pConexion, "CXP_Cierres", "Empresa", "Fecha", "Tipo") { }
     
         /// <summary>Leaves in Cols.Fecha the latest closing date of Cols.Tipo for Cols.Empresa (1900-01-01 when none).</summary>
         public void ObtenerUltimaFechaCierre()

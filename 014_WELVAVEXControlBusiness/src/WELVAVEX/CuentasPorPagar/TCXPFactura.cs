@@ -1,3 +1,4 @@
+using System;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Generales;
 
@@ -7,5 +8,19 @@ namespace WELVAVEX.CuentasPorPagar
     public partial class TCXPFactura : TTablaRegistros<TRegCXPFactura>
     {
         public TCXPFactura(Acceso_Generico pConexion) : base(pConexion, "CXP_Factura", "ID", "Empresa") { }
+
+        /// <summary>An invoice with ID 0 is new: it takes the next ID of its company.</summary>
+        public override bool Guardar()
+        {
+            try
+            {
+                if (Cols.ID == 0) Cols.ID = Siguiente("ID", "Empresa");
+            }
+            catch (Exception ex)
+            {
+                return Fallo(ex.Message, "Guardar");
+            }
+            return base.Guardar();
+        }
     }
 }

@@ -87,8 +87,10 @@ namespace WELVAVEX.Generales
             {
                 TInsert smt = new TInsert(_Transaccion.Conexion);
                 smt.Table = _Tabla;
+                // A column whose value is null is left out: it stays NULL.
                 foreach (PropertyInfo campo in Columnas())
-                    smt.Into(campo.Name, new TValue(Valor(campo.Name)));
+                    if (!(Valor(campo.Name) is DBNull))
+                        smt.Into(campo.Name, new TValue(Valor(campo.Name)));
                 return smt.Execute() || Fallo(smt.MSG_Error, "Guardar");
             }
             catch (Exception ex)
@@ -110,8 +112,10 @@ namespace WELVAVEX.Generales
             {
                 TUpdate smt = new TUpdate(_Transaccion.Conexion);
                 smt.Table = _Tabla;
+                // A column whose value is null is left as it stands.
                 foreach (string campo in pCampos)
-                    smt.SetValue(campo, new TValue(Valor(campo)));
+                    if (!(Valor(campo) is DBNull))
+                        smt.SetValue(campo, new TValue(Valor(campo)));
                 Llaves(smt);
                 return smt.Execute() || Fallo(smt.MSG_Error, pOrigen);
             }
