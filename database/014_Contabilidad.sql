@@ -281,3 +281,179 @@ CREATE TABLE CB_DetallePlantillas (
     Centro_CostoStr varchar(100) NULL
 )
 GO
+-- The fiscal close (Contabilidad_CerrarPeriodo): the income and expense subtypes, the closing
+-- rows of each account and the history of the catalogue, budget and cost-centre balances.
+CREATE TABLE CB_SubTiposCuentas (
+    ID int NOT NULL,
+    Tipo int NOT NULL,
+    Empresa int NOT NULL,
+    Nombre varchar(100) NULL,
+    OrdenadoX int NULL,
+    OrdenFiscal int NULL,
+    Fecha_Actualizacion datetime NULL,
+    Usuario_Modifica varchar(50) NULL,
+    Usuario_Fecha_Actualiza datetime NULL
+)
+GO
+CREATE TABLE CB_CierreFiscal (
+    Empresa int NOT NULL,
+    PeriodoIni datetime NOT NULL,
+    cuenta int NOT NULL,
+    Monto1 decimal(18,2) NULL,
+    Monto2 decimal(18,2) NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE CB_CatalogoHist (
+    Empresa int NOT NULL,
+    InicioPeriodo datetime NOT NULL,
+    FinPeriodo datetime NULL,
+    Cuenta int NOT NULL,
+    Saldo_00 decimal(18,2) NULL,
+    Saldo_01 decimal(18,2) NULL,
+    Saldo_02 decimal(18,2) NULL,
+    Saldo_03 decimal(18,2) NULL,
+    Saldo_04 decimal(18,2) NULL,
+    Saldo_05 decimal(18,2) NULL,
+    Saldo_06 decimal(18,2) NULL,
+    Saldo_07 decimal(18,2) NULL,
+    Saldo_08 decimal(18,2) NULL,
+    Saldo_09 decimal(18,2) NULL,
+    Saldo_10 decimal(18,2) NULL,
+    Saldo_11 decimal(18,2) NULL,
+    Saldo_12 decimal(18,2) NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE CB_PresupuestoHist (
+    Empresa int NOT NULL,
+    InicioPeriodo datetime NOT NULL,
+    FinPeriodo datetime NULL,
+    Cuenta int NOT NULL,
+    Saldo_01 decimal(18,2) NULL,
+    Saldo_02 decimal(18,2) NULL,
+    Saldo_03 decimal(18,2) NULL,
+    Saldo_04 decimal(18,2) NULL,
+    Saldo_05 decimal(18,2) NULL,
+    Saldo_06 decimal(18,2) NULL,
+    Saldo_07 decimal(18,2) NULL,
+    Saldo_08 decimal(18,2) NULL,
+    Saldo_09 decimal(18,2) NULL,
+    Saldo_10 decimal(18,2) NULL,
+    Saldo_11 decimal(18,2) NULL,
+    Saldo_12 decimal(18,2) NULL,
+    Fecha_Actualizacion datetime NULL,
+    Centro_Costo int NOT NULL
+)
+GO
+CREATE TABLE CB_CatalogoXCentroCostoHist (
+    Empresa int NOT NULL,
+    InicioPeriodo datetime NOT NULL,
+    FinPeriodo datetime NULL,
+    ID int NOT NULL,
+    Centro_Costo int NOT NULL,
+    Saldo_00 decimal(18,2) NULL,
+    Saldo_01 decimal(18,2) NULL,
+    Saldo_02 decimal(18,2) NULL,
+    Saldo_03 decimal(18,2) NULL,
+    Saldo_04 decimal(18,2) NULL,
+    Saldo_05 decimal(18,2) NULL,
+    Saldo_06 decimal(18,2) NULL,
+    Saldo_07 decimal(18,2) NULL,
+    Saldo_08 decimal(18,2) NULL,
+    Saldo_09 decimal(18,2) NULL,
+    Saldo_10 decimal(18,2) NULL,
+    Saldo_11 decimal(18,2) NULL,
+    Saldo_12 decimal(18,2) NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+-- Interface entries from payroll (GenerarAsientosIntAux): the system-wide flags (one row), the
+-- lines of an interface entry, and the payroll entries (PL_Asiento, Pl_AsientoDeta) and payroll
+-- types (Pl_TipoPlanilla) as 026's TAsiento, TAsientoDeta and TTipoPlanilla read them with
+-- DataRow.Field<T>, so their numbers, flags and dates are never null.
+CREATE TABLE CB_DatosGenerales (
+    HayBancos bit NOT NULL DEFAULT 0,
+    HayConta bit NOT NULL DEFAULT 0,
+    MonedaBase int NOT NULL DEFAULT 0,
+    HayServer bit NOT NULL DEFAULT 0,
+    HayOperacion bit NOT NULL DEFAULT 0,
+    HayOperacionNet bit NOT NULL DEFAULT 0,
+    HayFood bit NOT NULL DEFAULT 0,
+    HayRelojMarcador bit NOT NULL DEFAULT 0,
+    ExportarSAP bit NOT NULL DEFAULT 0,
+    ClienteSistema varchar(100) NULL,
+    HayAutoGestion bit NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE CB_DetalleInterfazAuxiliares (
+    Empresa int NOT NULL,
+    ID int NOT NULL,
+    Linea int NOT NULL,
+    Cuenta int NULL,
+    Monto decimal(18,2) NULL,
+    Descripcion varchar(500) NULL,
+    Credito bit NULL,
+    fecha datetime NULL,
+    documento varchar(100) NULL,
+    Centro_Costo int NULL,
+    TipoDoc int NULL
+)
+GO
+CREATE TABLE PL_Asiento (
+    Empresa int NOT NULL,
+    TipoPlanilla int NOT NULL,
+    NumNomina int NOT NULL,
+    Mes int NOT NULL,
+    Ano int NOT NULL,
+    FechaCreacion datetime NOT NULL DEFAULT '19000101',
+    Desde datetime NOT NULL DEFAULT '19000101',
+    Hasta datetime NOT NULL DEFAULT '19000101',
+    Estado varchar(1) NULL,
+    ConsecutivoUnico int NOT NULL DEFAULT 0,
+    AsientoConta int NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE Pl_AsientoDeta (
+    Empresa int NOT NULL,
+    TipoPlanilla int NOT NULL,
+    NumNomina int NOT NULL,
+    Mes int NOT NULL,
+    Ano int NOT NULL,
+    Linea int NOT NULL,
+    CtaContable int NOT NULL DEFAULT 0,
+    Descripcion varchar(500) NULL,
+    Documento varchar(100) NULL,
+    Credito bit NOT NULL DEFAULT 0,
+    Monto decimal(18,2) NOT NULL DEFAULT 0,
+    Centro_Costo int NOT NULL DEFAULT 0,
+    Centro_Costo2 int NOT NULL DEFAULT 0,
+    Centro_Costo3 int NOT NULL DEFAULT 0,
+    Centro_Costo4 int NOT NULL DEFAULT 0,
+    Centro_Costo5 int NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE Pl_TipoPlanilla (
+    Empresa int NOT NULL,
+    TipoPlanilla int NOT NULL,
+    NumNomina int NOT NULL DEFAULT 0,
+    Descripcion varchar(100) NULL,
+    Porc_Adelanto decimal(18,2) NOT NULL DEFAULT 0,
+    Horas_periodo decimal(18,2) NOT NULL DEFAULT 0,
+    Dias_periodo decimal(18,2) NOT NULL DEFAULT 0,
+    Periodicidad int NOT NULL DEFAULT 0,
+    DiaPago int NOT NULL DEFAULT 0,
+    AnoProceso int NOT NULL DEFAULT 0,
+    MesProceso int NOT NULL DEFAULT 0,
+    Desde datetime NOT NULL DEFAULT '19000101',
+    Hasta datetime NOT NULL DEFAULT '19000101',
+    Estado varchar(10) NULL,
+    State varchar(10) NULL,
+    TipoRebajoVacaciones smallint NOT NULL DEFAULT 0,
+    AplicaDeduccionFijas smallint NOT NULL DEFAULT 0,
+    Dias_Laborados varchar(50) NULL,
+    Corte_Realizado int NOT NULL DEFAULT 0,
+    Usuario_Modifica varchar(50) NULL,
+    Usuario_Fecha_Actualiza datetime NOT NULL DEFAULT '19000101'
+)
+GO

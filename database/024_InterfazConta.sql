@@ -17,7 +17,7 @@ GO
 CREATE TABLE Catalogo_Centro_Costo (
     Empresa int NULL,
     ID int NULL,
-    Centro_Costo int NULL,
+    Centro_Costo varchar(6) NULL,
     Nombre varchar(255) NULL,
     Padres varchar(255) NULL,
     Nivel bigint NULL,

@@ -151,7 +151,11 @@ Public Class TWhere
     Public Overridable Function Value(ByVal BD As TipoBaseDatos) As String
         Dim a As String = ""
         If IsNothing(_Valor3) Then
-            If _Comparacion = OperadoresFiltros.Diferente Then
+            If _Comparacion = OperadoresFiltros.Diferente AndAlso IsNothing(_Valor2) Then
+                ' Different from no value: the column holds one.
+                a = " AND   " & _Valor1.Fx(BD) & " is not null"
+
+            ElseIf _Comparacion = OperadoresFiltros.Diferente Then
                 a = " AND   " & _Valor1.Fx(BD) & " <> " & _Valor2.Fx(BD)
 
             ElseIf _Comparacion = OperadoresFiltros.Igual Then

@@ -117,8 +117,8 @@ namespace WELVAVEX.Planillas
                 // The constant columns keep this result shaped like ListarCredDeb's, so Record_Col
                 // can read every column by name whatever query produced the table.
                 Query.Selected(new TValue("", "CuentaSAP"));
-                Query.Selected(new TValue(((decimal)0.00), "Creditos"));
-                Query.Selected(new TValue(((decimal)0.00), "Debitos"));
+                Query.Selected(new TValue(0.00m, "Creditos"));
+                Query.Selected(new TValue(0.00m, "Debitos"));
                 Query.Selected(new TValue("", "CentroCosto"));
                 Query.Selected(new TValue("", "CentroCostoNomb"));
                 Query.Selected(new TValue("", "Cuenta"));
@@ -232,8 +232,8 @@ namespace WELVAVEX.Planillas
                 // These are placeholder columns with the same names Record_Col expects. Removing
                 // any of them makes Record_Col throw on the missing column.
                 Query.Selected(new TValue("", "CuentaSAP"));
-                Query.Selected(new TValue(((decimal)0.00), "Creditos"));
-                Query.Selected(new TValue(((decimal)0.00), "Debitos"));
+                Query.Selected(new TValue(0.00m, "Creditos"));
+                Query.Selected(new TValue(0.00m, "Debitos"));
                 Query.Selected(new TValue("", "CentroCosto"));
                 Query.Selected(new TValue("", "CentroCostoNomb"));
                 Query.Selected(new TValue("", "Cuenta"));
@@ -346,8 +346,8 @@ namespace WELVAVEX.Planillas
                 // This is the only list that reads CuentaSAP from the catalogue. The other lists
                 // return it as an empty string.
                 Query.Selected(new TField("C", "CuentaSAP", "CuentaSAP"));
-                Query.Selected(new TValue(((decimal)0.00), "Creditos"));
-                Query.Selected(new TValue(((decimal)0.00), "Debitos"));
+                Query.Selected(new TValue(0.00m, "Creditos"));
+                Query.Selected(new TValue(0.00m, "Debitos"));
                 Query.Selected(new TValue("", "CentroCosto"));
                 Query.Selected(new TValue("", "CentroCostoNomb"));
                 Query.Selected(new TValue("", "Cuenta"));
@@ -426,8 +426,8 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("A", "Mes"));
                 Query.Selected(new TField("A", "Ano"));
                 Query.Selected(new TValue("", "CuentaSAP"));
-                Query.Selected(new TValue(((decimal)0.00), "Creditos"));
-                Query.Selected(new TValue(((decimal)0.00), "Debitos"));
+                Query.Selected(new TValue(0.00m, "Creditos"));
+                Query.Selected(new TValue(0.00m, "Debitos"));
                 Query.Selected(new TValue("", "CentroCosto"));
                 Query.Selected(new TValue("", "CentroCostoNomb"));
                 Query.Selected(new TValue("", "Cuenta"));

@@ -8,7 +8,8 @@ Imports Xunit
 Public Module Base
     Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
-    Private ReadOnly _Azar As New Random()
+    ' A random start, then one more a test: no two tests of a run share a company.
+    Private _Ultima As Integer = New Random().Next(0, 900)
     Public Const Aplicado As String = "El sugerido ya fue aplicado, favor volver a cargarlo"
 
     Public Function Conexion() As Acceso_Generico
@@ -16,9 +17,7 @@ Public Module Base
     End Function
 
     Public Function Empresa_Nueva() As Integer
-        SyncLock _Azar
-            Return 8000 + _Azar.Next(1, 999)
-        End SyncLock
+        Return 8000 + Threading.Interlocked.Increment(_Ultima)
     End Function
 
     Public Function Escalar(pSql As String, ParamArray pValores() As Object) As Object

@@ -1,12 +1,13 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
 using Xunit;
 
 namespace WELVAVEX.ControlBusiness.Tests
 {
-    /// <summary>Jobs of the accounting façade (TContabilidad); companies 14200-14299 and 14600-14699.</summary>
+    /// <summary>Jobs of the accounting façade (TContabilidad); companies 14200-14299, 14600-14699 and 14900-14949.</summary>
     public class ContabilidadTests : IClassFixture<Registro>
     {
         readonly string _Llave;
@@ -15,6 +16,8 @@ namespace WELVAVEX.ControlBusiness.Tests
         readonly int _Numero = (int)(DateTime.Now.Ticks % 100000) + 1;
         // A company (Empresas row) of its own for each test of the posting, closing and planning jobs.
         readonly int _Compania = 14600 + (int)(DateTime.Now.Ticks % 20) * 5;
+        // A company of its own for the fiscal close and for the payroll interface.
+        readonly int _Propia = 14900 + (int)(DateTime.Now.Ticks % 25) * 2;
 
         public ContabilidadTests(Registro pRegistro)
         {
@@ -167,8 +170,121 @@ namespace WELVAVEX.ControlBusiness.Tests
             Assert.DoesNotContain(new TContabilidad().EncaPlantillas_ListarPlantillasRecurentesNoUsadas(_Llave, empresa, marzo), x => x.ID == plantilla.ID);
         }
 
-        /// <summary>A company whose working month is pPeriodo and whose fiscal year starts in January.</summary>
-        static void Empresa(int pEmpresa, DateTime pPeriodo)
+        [Fact]
+        public void Contabilidad_CerrarPeriodo_LlevaLaUtilidadALaCuentaDePerdidasYGananciasYAbreElAnoSiguiente()
+        {
+            int empresa = _Propia;
+            // Working month January 2024 of the fiscal year opened in January 2023; profit and loss: account 3, cost centre 9.
+            Empresa(empresa, new DateTime(2024, 1, 1), new DateTime(2023, 1, 1), 3, 9);
+            Filas("CB_SubTiposCuentas", empresa, new object[] { "ID", 41, "Tipo", 1, "Nombre", "Ingresos" });
+            Filas("Catalogo", empresa, new object[] { "ID", 2, "Cuenta", "4", "Padres", "", "Tipo", 41, "Saldo_03", -500m },
+                                       new object[] { "ID", 3, "Cuenta", "3", "Padres", "", "Tipo", 0, "Saldo_00", 0m });
+            Filas("Catalogo_Centro_Costo", empresa, new object[] { "ID", 9, "Centro_Costo", "9", "Nombre", "General" });
+            Filas("CB_CatalogoXCentroCosto", empresa, new object[] { "ID", 2, "Centro_Costo", 9, "Saldo_03", -500m },
+                                                      new object[] { "ID", 3, "Centro_Costo", 9, "Saldo_00", 0m });
+            foreach (string tabla in new[] { "CB_CierreFiscal", "CB_CatalogoHist", "CB_PresupuestoHist", "CB_CatalogoXCentroCostoHist" })
+                Filas(tabla, empresa);
+
+            Assert.Equal("", new TContabilidad().Contabilidad_CerrarPeriodo(_Llave, empresa, "admin"));
+            Assert.Equal(-500m, new TContabilidad().Catalogo_Consulta(_Llave, empresa, 3).Saldo_00);
+            Assert.Equal(0m, new TContabilidad().Catalogo_Consulta(_Llave, empresa, 2).Saldo_03);
+            Assert.Equal(-500m, new TContabilidad().CatalogoXCentroCosto_Consulta(_Llave, empresa, 3, 9).Saldo_00);
+            Assert.Equal(-500m, new TContabilidad().CierreFiscal_Consulta(_Llave, empresa, new DateTime(2023, 1, 1), 2).Monto2);
+            // The fiscal year 2024 is now open and its months are not over.
+            Assert.Equal("No se puede hacer un cierre fiscal de un periodo que no ha finalizado.",
+                         new TContabilidad().Contabilidad_CerrarPeriodo(_Llave, empresa, "admin"));
+        }
+
+        [Fact]
+        public void GenerarAsientosIntAux_PasaElAsientoDePlanillaALaInterfazYLoMarcaEnviado()
+        {
+            int empresa = _Propia + 1;
+            Filas("Pl_TipoPlanilla", empresa, new object[] { "TipoPlanilla", 1, "Descripcion", "Quincenal" });
+            Filas("PL_Asiento", empresa, new object[] { "TipoPlanilla", 1, "NumNomina", 12, "Mes", 3, "Ano", 2023, "Estado", "P",
+                                                        "Desde", new DateTime(2023, 3, 1), "Hasta", new DateTime(2023, 3, 15) });
+            object[] linea = { "TipoPlanilla", 1, "NumNomina", 12, "Mes", 3, "Ano", 2023, "Monto", 1000m, "Documento", "N12", "Centro_Costo", 9 };
+            Filas("Pl_AsientoDeta", empresa, linea.Concat(new object[] { "Linea", 1, "CtaContable", 10, "Descripcion", "Salarios" }).ToArray(),
+                                             linea.Concat(new object[] { "Linea", 2, "CtaContable", 20, "Descripcion", "Bancos", "Credito", true }).ToArray());
+            Filas("CB_InterfazAuxiliares", empresa);
+            Filas("CB_DetalleInterfazAuxiliares", empresa);
+            // CB_DatosGenerales is the system's one row of flags: export is switched on for this run and put back after it.
+            TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            TQuery flags = new TQuery(t.Conexion);
+            flags.Selected(new TField("A", "ExportarSAP"));
+            flags.From(new TFrom("CB_DatosGenerales", "A", true));
+            Assert.True(flags.Open(), flags.MSG_Error);
+            t.Conexion.Close();
+            bool? antes = flags.Data.Rows.Count == 0 ? (bool?)null : Convert.ToBoolean(flags.Data.Rows[0][0]);
+            Exportar(antes, true);
+            try
+            {
+                Assert.Equal("", new TContabilidad().GenerarAsientosIntAux(_Llave, empresa, 1, 12, 3, 2023, 4, 2));
+            }
+            finally
+            {
+                Exportar(antes, antes);
+            }
+
+            var encabezado = Assert.Single(new TContabilidad().InterfazAuxiliares_Listar(_Llave, new ParamFilter { Empresa = empresa }));
+            Assert.Equal("Planilla: Quincenal Nomina #12, desde el 01/03/2023, hasta 15/03/2023", encabezado.Descripcion);
+            Assert.True(encabezado.Terminado);
+            var detalle = new TContabilidad().DetalleInterfazAuxiliares_Listar(_Llave, new ParamFilter { Empresa = empresa, Id = encabezado.ID });
+            Assert.Equal(new[] { 10, 20 }, detalle.OrderBy(x => x.Linea).Select(x => x.Cuenta));
+            Assert.True(detalle.Single(x => x.Linea == 2).Credito);
+            t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            var asiento = new WELVAVEX.Planillas.TAsiento(t.Conexion);
+            asiento.Cols = new TRegAsiento { Empresa = empresa, TipoPlanilla = 1, NumNomina = 12, Mes = 3, Ano = 2023 };
+            Assert.True(asiento.ListKey(), asiento.MsgError);
+            t.Conexion.Close();
+            Assert.Equal("S", asiento.Cols.Estado);
+        }
+
+        /// <summary>Sets ExportarSAP of the row of CB_DatosGenerales; with no row before (pAntes null), adds it and with pValor null takes it away.</summary>
+        static void Exportar(bool? pAntes, bool? pValor)
+        {
+            TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            if (pAntes != null)
+            {
+                TUpdate cambiar = new TUpdate(t.Conexion) { Table = "CB_DatosGenerales" };
+                cambiar.SetValue("ExportarSAP", new TValue(pValor.Value));
+                Assert.True(cambiar.Execute(), cambiar.MSG_Error);
+            }
+            else if (pValor != null)
+            {
+                TInsert agregar = new TInsert(t.Conexion) { Table = "CB_DatosGenerales" };
+                agregar.Into("ExportarSAP", new TValue(pValor.Value));
+                Assert.True(agregar.Execute(), agregar.MSG_Error);
+            }
+            else
+            {
+                TDelete quitar = new TDelete(t.Conexion) { Table = "CB_DatosGenerales" };
+                Assert.True(quitar.Execute(), quitar.MSG_Error);
+            }
+            t.Conexion.Close();
+        }
+
+        /// <summary>Replaces the rows of pTabla of company pEmpresa with pFilas (pairs of column and value).</summary>
+        static void Filas(string pTabla, int pEmpresa, params object[][] pFilas)
+        {
+            TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
+            TDelete borrar = new TDelete(t.Conexion);
+            borrar.Table = pTabla;
+            borrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+            Assert.True(borrar.Execute(), borrar.MSG_Error);
+            foreach (object[] fila in pFilas)
+            {
+                TInsert smt = new TInsert(t.Conexion);
+                smt.Table = pTabla;
+                smt.Into("Empresa", new TValue(pEmpresa));
+                for (int i = 0; i < fila.Length; i += 2)
+                    smt.Into((string)fila[i], new TValue(fila[i + 1]));
+                Assert.True(smt.Execute(), smt.MSG_Error);
+            }
+            t.Conexion.Close();
+        }
+
+        /// <summary>A company whose working month is pPeriodo, whose fiscal year starts in January (or at pInicioPeriodo) and whose profit and loss go to pPerdGanan and pPerdGananCC.</summary>
+        static void Empresa(int pEmpresa, DateTime pPeriodo, DateTime? pInicioPeriodo = null, int pPerdGanan = 0, int pPerdGananCC = 0)
         {
             TTransaction t = new TTransaction(new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL));
             TDelete borrar = new TDelete(t.Conexion);
@@ -180,7 +296,9 @@ namespace WELVAVEX.ControlBusiness.Tests
             smt.Into("ID", new TValue(pEmpresa));
             smt.Into("Nombre", new TValue("Empresa " + pEmpresa));
             smt.Into("Periodo", new TValue(pPeriodo));
-            smt.Into("InicioPeriodo", new TValue(new DateTime(pPeriodo.Year, 1, 1)));
+            smt.Into("InicioPeriodo", new TValue(pInicioPeriodo ?? new DateTime(pPeriodo.Year, 1, 1)));
+            smt.Into("PerdGanan", new TValue(pPerdGanan));
+            smt.Into("PerdGananCC", new TValue(pPerdGananCC));
             smt.Into("UtilizaCentroCosto", new TValue(true));
             Assert.True(smt.Execute(), smt.MSG_Error);
             t.Conexion.Close();

@@ -8,7 +8,8 @@ Imports Xunit
 Public Module Base
     Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
-    Private ReadOnly _Azar As New Random()
+    ' A random start, then one more a call: no two tests of a run share a company.
+    Private _Ultima As Integer = New Random().Next(0, 900)
 
     Public Function Conexion() As Acceso_Generico
         Return New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion
@@ -16,9 +17,7 @@ Public Module Base
 
     ''' <summary>A company of this run's own, so that reruns and other projects do not share its rows.</summary>
     Public Function Empresa_Nueva() As Integer
-        SyncLock _Azar
-            Return 19000 + _Azar.Next(1, 999)
-        End SyncLock
+        Return 19000 + Threading.Interlocked.Increment(_Ultima)
     End Function
 
     Public Function Escalar(pSql As String, ParamArray pValores() As Object) As Object

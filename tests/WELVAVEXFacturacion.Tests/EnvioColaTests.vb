@@ -13,7 +13,8 @@ Public Class EnvioColaTests
 
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
-    Private Shared ReadOnly _Azar As New Random()
+    ' A random start, then one more a call: no two tests of a run share a company.
+    Private Shared _Ultima As Integer = New Random().Next(0, 900)
 
     Private Const Recibo As String = "<Factura><Documento><Linea Texto='FACTURA 900' Alineacion='1' Formato='1' /></Documento></Factura>"
 
@@ -31,9 +32,7 @@ Public Class EnvioColaTests
     ''' <summary>A company with one queue entry of pFacturaTipo to pCorreo; returns the company.</summary>
     Private Shared Function Entrada_En_Cola(pFacturaTipo As Integer, pCorreo As String) As Integer
         Dim vEmpresa As Integer
-        SyncLock _Azar
-            vEmpresa = 20000 + _Azar.Next(1, 999)
-        End SyncLock
+        vEmpresa = 20000 + Threading.Interlocked.Increment(_Ultima)
         Escalar("Insert Into Empresa (Emp_Id, Emp_Nombre) Values (@p0, 'Empresa Facturacion')", vEmpresa)
         Escalar("Insert Into Cadena (Emp_Id, Cadena_Id, Cadena_Nombre, Cadena_Imagen_Logo_Path) Values (@p0, 1, 'Cadena', 'logo.png')", vEmpresa)
         Escalar("Insert Into Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Cadena_Id) Values (@p0, 1, 'Sucursal', 1)", vEmpresa)

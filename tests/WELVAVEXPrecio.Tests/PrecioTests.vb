@@ -8,16 +8,15 @@ Imports Xunit
 Public Class PrecioTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
-    Private Shared ReadOnly _Azar As New Random()
+    ' A random start, then one more a call: no two tests of a run share a company.
+    Private Shared _Ultima As Integer = New Random().Next(0, 900)
 
     Private Shared Function Conexion() As Acceso_Generico
         Return New TTransaction(New Acceso_MSSQLServer(_Cadena, TipoBaseDatos.MSSQL)).Conexion
     End Function
 
     Private Shared Function Empresa_Nueva() As Integer
-        SyncLock _Azar
-            Return 28000 + _Azar.Next(1, 999)
-        End SyncLock
+        Return 28000 + Threading.Interlocked.Increment(_Ultima)
     End Function
 
     Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object

@@ -53,15 +53,11 @@ namespace WELVAVEX.Contabilidad
             }
         }
 
-        /// <summary>Adds Cols.Monto (the year's profit) to the opening balance of the account Cols.ID in the centre Cols.Centro_Costo.</summary>
+        /// <summary>Adds Cols.Monto (the year's profit) to the opening balance of the account Cols.ID in the centre Cols.Centro_Costo of Cols.Empresa.</summary>
         public bool ActualizaUtilidad()
         {
             decimal utilidad = Cols.Monto;
-            if (!Consultar("ActualizaUtilidad", smt =>
-            {
-                smt.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
-                smt.Where(new TField("A", "Centro_Costo"), OperadoresFiltros.Igual, new TValue(Cols.Centro_Costo));
-            }))
+            if (!ListKey())
                 return MsgError == "No hay datos por mostrar";
             Cols.Saldo_00 = Cols.Saldo_00 + utilidad;
             return Actualizar("ActualizaUtilidad", "Saldo_00");

@@ -13,10 +13,13 @@ namespace WELVAVEX.Contabilidad
     {
         public TCentroCosto(Acceso_Generico pConexion) : base(pConexion, "Catalogo_Centro_Costo", "Empresa", "ID") { }
 
-        /// <summary>Loads the centre by company and code (Cols.Centro_Costo).</summary>
+        /// <summary>Loads the centre by company and code (Cols.Centro_Costo); with none, Cols is left empty (ID null).</summary>
         public bool ListKeyCentroCosto()
         {
-            return BuscarXCentroCostoStr(Cols.Empresa, Cols.Centro_Costo);
+            if (BuscarXCentroCostoStr(Cols.Empresa, Cols.Centro_Costo))
+                return true;
+            Cols = new TRegCentroCosto();
+            return false;
         }
 
         public bool BuscarXCentroCostoStr(long pEmpresa, string pCentro_Costo)
