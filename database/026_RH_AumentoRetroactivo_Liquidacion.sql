@@ -35,7 +35,7 @@ CREATE TABLE RH_AccionPersonal (
     Empleado int NOT NULL,
     Numero int NOT NULL,
     Tipo varchar(5) NULL,
-    Fecha varchar(10) NULL,
+    Fecha datetime NULL,
     Comentario varchar(500) NULL,
     Estado varchar(1) NULL,
     TipoAccionInformativa int NULL,

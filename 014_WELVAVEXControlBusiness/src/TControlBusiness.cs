@@ -46,7 +46,11 @@ namespace WELVAVEX.ControlBusiness
         protected bool ValidarConexion(string pConexion)
         {
             TSegUsuario lUsuarios = new TSegUsuario(_TransaccionSEG.Conexion);
-            return lUsuarios.ValidarLlave(pConexion);
+            bool valida = lUsuarios.ValidarLlave(pConexion);
+            // The façades close only _Transaccion's connection: a security connection of its own
+            // is closed here, or each call would keep one open.
+            if (_TransaccionSEG != _Transaccion) _TransaccionSEG.Conexion.Close();
+            return valida;
         }
         /// <summary>
         /// Wraps a message in a one-table, one-row DataSet, with table "Errores" and column

@@ -783,7 +783,7 @@ namespace WELVAVEX.ControlBusiness
                         _RegOrg.PadreID = 0;
                         _RegOrg.Composicion = "E" + _RegM.ID.ToString() + "A0D0S0O0";
                         _Resultado.Add(_RegOrg);
-                        Organigrama_Area(ref _Resultado, _LAreas, _Ldepartamentos, _Lsecciones, _Loficinas, _RegOrg.ID, ComposicionReg, _RegOrg.ID, ref ContNodo);
+                        Organigrama_Area(ref _Resultado, _LAreas, _Ldepartamentos, _Lsecciones, _Loficinas, _RegOrg.ID, ComposicionReg, _RegM.ID, ref ContNodo);
                     }
                 }
                 else

@@ -39,6 +39,8 @@ echo $! >"$state/standin.pid"
 for i in $(seq 100); do (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.2; done
 (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null || { cat "$state/standin.log"; exit 1; }
 
+# Name order is byte order, whatever the machine's locale: a script may alter tables of one before it.
+export LC_ALL=C
 scripts=("$root"/database/*.sql)
 if [ -e "${scripts[0]}" ]; then
   dotnet "$state/bin/SqlServerStandIn.dll" apply "$database" "${scripts[@]}"

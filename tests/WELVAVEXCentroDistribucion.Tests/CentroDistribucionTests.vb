@@ -4,6 +4,10 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.CentroDistribucion
 Imports Xunit
 
+' Classes run one at a time: once, with them side by side, a pre-dispatch lookup answered as if for
+' another class's dispatch (cause not found).
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Connection to the SQL Server stand-in and the rows the tests prepare (companies 12000-12999).</summary>
 Public Module Base
     Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),

@@ -6,6 +6,6 @@ namespace WELVAVEX.Contabilidad
     /// <summary>Rows of CB_CentrosCost, one TRegCentrosCost each.</summary>
     public partial class TCentrosCost : TTablaRegistros<TRegCentrosCost>
     {
-        public TCentrosCost(Acceso_Generico pConexion) : base(pConexion, "CB_CentrosCost", "ID", "Empresa", "Numero") { }
+        public TCentrosCost(Acceso_Generico pConexion) : base(pConexion, "CB_CentrosCost", "ID") { }
     }
 }

@@ -6,6 +6,6 @@ namespace WELVAVEX.Contabilidad
     /// <summary>Rows of CB_Parametros, one TRegParametros each.</summary>
     public partial class TParametros : TTablaRegistros<TRegParametros>
     {
-        public TParametros(Acceso_Generico pConexion) : base(pConexion, "CB_Parametros", "Empresa") { }
+        public TParametros(Acceso_Generico pConexion) : base(pConexion, "CB_Parametros", "Empresa", "TipoAsiento") { }
     }
 }

@@ -7,5 +7,16 @@ namespace WELVAVEX.RH
     public partial class THijos : TTablaRegistros<TRegHijos>
     {
         public THijos(Acceso_Generico pConexion) : base(pConexion, "USP_Cnf_Hijos", "Empresa", "Empleado", "Linea") { }
+
+        /// <summary>Deletes the child Cols names; Linea -1 deletes every child of the employee.</summary>
+        public override bool Eliminar()
+        {
+            if (Cols.Linea != -1) return base.Eliminar();
+            TDelete smt = new TDelete(_Transaccion.Conexion);
+            smt.Table = _Tabla;
+            smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
+            smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
+            return smt.Execute() || Fallo(smt.MSG_Error, "Eliminar");
+        }
     }
 }
