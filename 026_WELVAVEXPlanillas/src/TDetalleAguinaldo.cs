@@ -233,9 +233,8 @@ namespace WELVAVEX.Planillas
                     if (qConsulta.RowCount > 0)
                     {
                         cols.Acumulado = qConsulta.Data.Rows[0]["Ingresos"] != DBNull.Value ? qConsulta.Data.Rows[0].Field<decimal>("Ingresos") : 0.0m;
-                        // The foreign-currency total is read as double while the local total is
-                        // decimal; the types must match what the database returns or Field throws.
-                        cols.AcumuladoMonedaExtranjera = qConsulta.Data.Rows[0]["Ingresos_Moneda_Extranjera"] != DBNull.Value ? qConsulta.Data.Rows[0].Field<double>("Ingresos_Moneda_Extranjera") : 0.0;
+                        // The foreign-currency total is a decimal sum like the local one; the record keeps it as double.
+                        cols.AcumuladoMonedaExtranjera = qConsulta.Data.Rows[0]["Ingresos_Moneda_Extranjera"] != DBNull.Value ? Convert.ToDouble(qConsulta.Data.Rows[0]["Ingresos_Moneda_Extranjera"]) : 0.0;
                     }
                     else
                     {

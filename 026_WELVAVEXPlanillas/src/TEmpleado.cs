@@ -1608,6 +1608,7 @@ namespace WELVAVEX.Planillas
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j);
 
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Empresa));
                 query.Where(new TField("A", "estado"), OperadoresFiltros._igual_, new TValue("A"));
                 query.Where(new TField("B", "Empleado"), OperadoresFiltros._es_nulo_, null);
 

@@ -10,6 +10,12 @@ namespace WELVAVEX.AccesoTablas
     {
         public TMonedas(Acceso_Generico pConexion) : base(pConexion, "Monedas", "ID") { }
 
+        /// <summary>The row's columns; Empresas and Codigo_Tributacion of the record are not in Monedas.</summary>
+        static TMonedas()
+        {
+            CamposTabla = new[] { "ID", "Empresa", "Nombre", "Nombre_Corto", "Descripcion", "Es_Base", "Fecha_Actualizacion", "Codigo" };
+        }
+
         /// <summary>The currencies that match pParam (Empresa), as the web pages show them; empty when there are none.</summary>
         public List<TREG_Monedas> Lista_Web(ParamFilter pParam)
         {
