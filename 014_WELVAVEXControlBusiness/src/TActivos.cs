@@ -1115,7 +1115,7 @@ namespace WELVAVEX.ControlBusiness
                 
                 if (_Cont_Detalle.Validacion_Masiva(pDsArticulos, pAccion, pUsuario))
                 {
-                    // The result DataSet is the _Data of the detail object, filled by
+                    // The result DataSet is the Data of the detail object, filled by
                     // Validacion_Masiva from pDsArticulos, pAccion and pUsuario.
                     response = _Cont_Detalle.Data;
                 }

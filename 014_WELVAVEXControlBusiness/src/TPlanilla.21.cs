@@ -509,7 +509,7 @@ namespace WELVAVEX.ControlBusiness
                     }
                     else
                     {
-                        // Copy detaches the table from the internal _Data set, so the caller gets
+                        // Copy detaches the table from the object's Data set, so the caller gets
                         // an independent table.
                         vResultado = _HorarioMarcasJustificacion.Data.Tables[0].Copy();
                     }

@@ -440,6 +440,7 @@ namespace WELVAVEX.ControlBusiness
             {
                 if (ValidarConexion(pConexion) == true)
                 {
+                    _Empleado = new TEmpleado(_Transaccion.Conexion);
                     if (_Empleado.ListarValidaCese(pParam))
                     {
                         listEmpleado = _Empleado.ColsList;

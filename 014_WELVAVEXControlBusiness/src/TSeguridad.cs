@@ -1277,7 +1277,7 @@ namespace WELVAVEX.ControlBusiness
         /// Login without a connection check. This returns null when validation fails, and callers
         /// must test for null rather than for MsgError.
         /// </summary>
-        public TRegSegUsuario Seg_Usuario_Login(Int32 pModulo_Id, string pLogin, string pPassword, TipoValidacion pTipoValidacion)
+        public TRegSegUsuario Seg_Usuario_Login(Int32 pModulo_Id, string pLogin, string pPassword, ESegTipoValidacion pTipoValidacion)
         {
             TRegSegUsuario _Usuario = null;
             TSegUsuario _Obj = new TSegUsuario(_TransaccionSEG.Conexion);
@@ -1333,7 +1333,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _Menu = new TSegMenu(_TransaccionSEG.Conexion);
                     ParamFilter oParam = new ParamFilter();
-                    oParam.Modulo = pModulo;
+                    oParam.Modulo_Id = pModulo;
                     
                     if (_Menu.Listar(oParam))
                     {
@@ -1464,7 +1464,7 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _PerfilAcceso = new TSegPerfilAcceso(_TransaccionSEG.Conexion);
                     ParamFilter oParam = new ParamFilter();
-                    oParam.Modulo = pModulo;
+                    oParam.Modulo_Id = pModulo;
 
                     if (_PerfilAcceso.listPerfilAccesoN(pPerfilAccesoID, String.Empty))
                     {
@@ -1853,7 +1853,7 @@ namespace WELVAVEX.ControlBusiness
             TSegUsuario _Usu = new TSegUsuario(_TransaccionSEG.Conexion);
             if (_Usu.Genera_Menu_Usuario(pModuloId, pRolId, pUsuarioId))
             {
-                oRet = _Usu.Data;
+                oRet = _Usu._Data;
             }
             _TransaccionSEG.Conexion.Close();
 
@@ -1930,7 +1930,7 @@ namespace WELVAVEX.ControlBusiness
                 TSegMenu _Obj = new TSegMenu(_TransaccionSEG.Conexion);
                 if (_Obj.Listar_ConPermisos_x_Usuario(pModulo_Id, pRol_Id, pUsuario_Id))
                 {
-                    oRet = _Obj.Data;
+                    oRet = _Obj._Data;
                 }
                 else
                 {
@@ -1962,7 +1962,7 @@ namespace WELVAVEX.ControlBusiness
         /// Every failure, whether an invalid connection, a refusal or an exception, collapses to
         /// false with no message. This method does not close the connection.
         /// </summary>
-        public bool Seg_Actualizar_Menu_Usuario(string pConexion, List<TRegSegMenuXUsuario> dt)
+        public bool Seg_Actualizar_Menu_Usuario(string pConexion, List<TRegSegMenuxUsuario> dt)
         {
             try
             {
@@ -2293,7 +2293,7 @@ namespace WELVAVEX.ControlBusiness
                 bool result = false;
                 try
                 {
-                    TManagerTable _Tabla = new TSegPerfilAcceso(_TransaccionSEG.Conexion);
+                    TManagerTable _Tabla = new TManagerTable(_TransaccionSEG.Conexion);
                     // The next identity is read before the insert and then stamped on every child
                     // row as its profile id. Reading it after the insert would return the value
                     // for a later profile. For example, if the table's next id is 12, the new
@@ -2513,7 +2513,7 @@ namespace WELVAVEX.ControlBusiness
                 _TransaccionSEG.BeginTransaction();
                 try
                 {
-                    TManagerTable _Tabla = new TSegUsuario(_TransaccionSEG.Conexion);
+                    TManagerTable _Tabla = new TManagerTable(_TransaccionSEG.Conexion);
                     int _ConsecUsuario = _Tabla.GetNext_Identity("Seg_Usuario", "Usuario_ID");
                     _TransaccionSEG.Commit();
                 }

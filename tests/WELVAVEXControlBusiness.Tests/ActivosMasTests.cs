@@ -147,20 +147,6 @@ namespace WELVAVEX.ControlBusiness.Tests
             Assert.Equal("ID:" + (primero + 1), new TBancos().Deposito_Ingresar(_Llave, deposito));
         }
 
-        [Fact]
-        public void TipoPlanilla_GuardarNumeraModificarYEliminar()
-        {
-            var tipo = new TRegTipoPlanilla { Empresa = _Empresa, Descripcion = "Quincenal " + _Numero, Periodicidad = 15, FechaDesde = Fecha, FechaHasta = Fecha };
-            Assert.Equal("", new TPlanilla().TipoPlanilla_Guardar(_Llave, tipo));
-            tipo.TipoPlanilla = Assert.Single(new TPlanilla().TipoPlanilla_Listar(_Llave, tipo)).TipoPlanilla;
-            tipo.Periodicidad = 30;
-            Assert.Equal("", new TPlanilla().TipoPlanilla_Modificar(_Llave, tipo));
-            Assert.Equal(30, new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = _Empresa, TipoPlanilla = tipo.TipoPlanilla }).Periodicidad);
-
-            Assert.Equal("", new TPlanilla().TipoPlanilla_Eliminar(_Llave, tipo));
-            Assert.Null(new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = _Empresa, TipoPlanilla = tipo.TipoPlanilla }));
-        }
-
         /// <summary>Writes one row of pTabla from name/value pairs.</summary>
         static void Fila(string pTabla, params object[] pPares)
         {

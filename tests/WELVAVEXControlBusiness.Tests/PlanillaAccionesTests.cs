@@ -76,6 +76,7 @@ namespace WELVAVEX.ControlBusiness.Tests
             finally
             {
                 vServidor.Stop();
+                Escalar("Delete From Parametro_Generales Where Parametro_Nombre In ('MailServerAddress', 'MailPort', 'MailUsername')");
             }
         }
 

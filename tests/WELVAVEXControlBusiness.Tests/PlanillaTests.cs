@@ -1,6 +1,7 @@
 using System;
 using System.Data.SqlClient;
 using System.IO;
+using System.Linq;
 using WELVAVEX.AccesoTablas;
 using WELVAVEX.Planillas;
 using Xunit;
@@ -51,7 +52,8 @@ namespace WELVAVEX.ControlBusiness.Tests
 
                 Assert.Equal("", new TPlanilla().EnvioCorreo(500));
 
-                string vTexto = File.ReadAllText(Assert.Single(Directory.GetFiles(vCarpeta, "*.eml")));
+                // The queue may hold other tests' messages too: this one is the mail to its employee.
+                string vTexto = Directory.GetFiles(vCarpeta, "*.eml").Select(File.ReadAllText).Single(t => t.Contains("<empleado@example.com>"));
                 Assert.Contains("X-Envelope-To: <empleado@example.com> <jefe@example.com>", vTexto);
                 Assert.Contains("Subject: Solicitud aprobada", vTexto);
                 Assert.Equal(0, Convert.ToInt32(Escalar("Select Count(*) From PL_ColaCorreos Where Empresa = @p0 And Id = @p1", Empresa, _Dato)));
@@ -59,6 +61,7 @@ namespace WELVAVEX.ControlBusiness.Tests
             finally
             {
                 vServidor.Stop();
+                Escalar("Delete From Parametro_Generales Where Parametro_Nombre In ('MailServerAddress', 'MailPort', 'MailUsername')");
             }
         }
 

@@ -59,6 +59,19 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void EmpleadosValidaCese_ListaLosActivosSinCeseDeLaEmpresa()
+        {
+            const int EmpresaCese = 16304;
+            EmpleadoActivo(EmpresaCese, _Empleado, 500000, 0);
+            EmpleadoActivo(EmpresaCese, _Empleado + 1, 500000, 0);
+            Escalar("Insert Into RH_AccionPersonal (Empresa, Empleado, Numero, Tipo, Estado) Values (@p0, @p1, 1, 'CE', 'A')", EmpresaCese, _Empleado + 1);
+
+            List<TRegEmpleado> vLista = new TPlanilla().Empleados_ListarValidaCese(_Llave, new ParamFilter { Empresa = EmpresaCese });
+
+            Assert.Equal(_Empleado, Assert.Single(vLista).Empleado);
+        }
+
+        [Fact]
         public void AnularIncapacidadVersionV_AnulaLaIncapacidadYSuAccionYDesmarcaAlEmpleado()
         {
             Escalar("Insert Into PL_Empleados (Empresa, Empleado, Estado, Incapacitado) Values (@p0, @p1, 'A', 'M')", Empresa, _Empleado);

@@ -26,7 +26,7 @@ Public Class RegistroGalvovel
 End Class
 
 ''' <summary>
-''' DSB_Venta is this project's alone: Venta_Insert empties it before each load. The seed's user 1
+''' Venta_Insert empties DSB_Venta before each load (ServiciosWCF.Tests' dashboard facts also write it; projects run one at a time). The seed's user 1
 ''' (role 1) sees branch 1 of company 1 and not branch 2.
 ''' </summary>
 Public Class DashVentaTests

@@ -37,7 +37,9 @@ namespace WELVAVEX.Contabilidad
         {
             return Consultar("ObtenerAsiento", smt =>
             {
-                smt.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
+                // Ids are numbered across companies: a zero company leaves that filter out.
+                if (pParam.Empresa > 0)
+                    smt.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 smt.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
             });
         }
