@@ -1,13 +1,14 @@
 #!/usr/bin/env bash
 # Starts the SQL Server stand-in (a stand-in for SQL Server for runs and tests, not SQL Server; see Program.cs):
 # Debian's PostgreSQL, a fresh database, the stand-in on 127.0.0.1:${SQLSTANDIN_PORT:-1433}, then database/*.sql
-# applied in name order through the stand-in's rewriting. Run it again to start over with a clean database.
+# applied in name order through the stand-in's rewriting. $SQLSTANDIN_CLUSTER names another PostgreSQL cluster. Run it again to start over with a clean database.
 set -euo pipefail
 here="$(cd "$(dirname "$0")" && pwd)"
 root="$(cd "$here/../.." && pwd)"
 port="${SQLSTANDIN_PORT:-1433}"
 database="${SQLSTANDIN_DATABASE:-WELVAVEX}"
 state="${SQLSTANDIN_STATE:-/tmp/sqlstandin}"
+cluster="${SQLSTANDIN_CLUSTER:-main}"
 mkdir -p "$state"
 
 if ! ls /usr/lib/postgresql/*/bin/postgres >/dev/null 2>&1; then
@@ -15,9 +16,9 @@ if ! ls /usr/lib/postgresql/*/bin/postgres >/dev/null 2>&1; then
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq postgresql >/dev/null
 fi
 version="$(ls /usr/lib/postgresql | sort -n | tail -1)"
-pg_lsclusters -h | grep -q "^$version *main " || pg_createcluster "$version" main >/dev/null
-pg_lsclusters -h | grep -q "^$version *main .*online" || pg_ctlcluster "$version" main start
-pgport="$(pg_lsclusters -h | awk -v v="$version" '$1 == v && $2 == "main" { print $3 }')"
+pg_lsclusters -h | grep -q "^$version *$cluster " || pg_createcluster "$version" "$cluster" >/dev/null
+pg_lsclusters -h | grep -q "^$version *$cluster .*online" || pg_ctlcluster "$version" "$cluster" start
+pgport="$(pg_lsclusters -h | awk -v v="$version" -v c="$cluster" '$1 == v && $2 == c { print $3 }')"
 psql() { su postgres -c "psql -p $pgport -qAt -v ON_ERROR_STOP=1 -c \"$1\"" ; }
 for i in $(seq 50); do psql "SELECT 1" >/dev/null 2>&1 && break; sleep 0.2; done
 psql "ALTER ROLE postgres PASSWORD 'postgres'"
