@@ -62,6 +62,7 @@ GO
 CREATE TABLE Seg_Usuario_x_Rol (
     Usuario_Id int NOT NULL,
     Rol_Id int NOT NULL,
+    Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Usuario_Id, Rol_Id)
 )
 GO
@@ -146,7 +147,8 @@ CREATE TABLE Seg_Menu (
     Menu_Imagen_Grupo varchar(255) NULL,
     Menu_CSS varchar(100) NULL,
     Menu_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Modulo_Id, Menu_Id)
+    PRIMARY KEY (Modulo_Id, Menu_Id),
+    BD_Id int NULL
 )
 GO
 CREATE TABLE Seg_Menu_Opciones (
@@ -427,7 +429,8 @@ GO
 CREATE TABLE Bit_Tabla_Borrar (
     Tabla_Nombre varchar(100) NULL,
     Consecutivo bigint NULL,
-    Tabla_Fec_Borra datetime NULL
+    Tabla_Fec_Borra datetime NULL,
+    Bit_Id int NULL
 )
 GO
 CREATE TABLE Sucursal_OffLine (
@@ -537,21 +540,37 @@ CREATE TABLE LDLIC_Licencia (
 GO
 CREATE TABLE Empresa (
     Emp_Id int NOT NULL PRIMARY KEY,
-    Emp_Nombre varchar(100) NULL
+    Emp_Nombre varchar(100) NULL,
+    Emp_Actividad_Economica varchar(255) NULL,
+    Emp_Codigo_Establecimiento_MH varchar(255) NULL,
+    Emp_Tipo_Establecimiento varchar(255) NULL,
+    Nivel1_Id int NULL,
+    Nivel2_Id int NULL
 )
 GO
 CREATE TABLE Cadena (
     Emp_Id int NOT NULL,
     Cadena_Id int NOT NULL,
     Cadena_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Cadena_Id)
+    PRIMARY KEY (Emp_Id, Cadena_Id),
+    Cadena_Cuenta_Conta_Nombre_Red varchar(255) NULL,
+    Cadena_Cuenta_Conta_Red varchar(255) NULL,
+    Cadena_Descripcion_Apartados varchar(255) NULL,
+    Cadena_Descripcion_Movimientos varchar(255) NULL,
+    Cadena_Descripcion_Ventas varchar(255) NULL,
+    Cadena_Tipo_Asiento_Apartados varchar(255) NULL,
+    Cadena_Tipo_Asiento_Movimientos varchar(255) NULL,
+    Cadena_Tipo_Asiento_Ventas varchar(255) NULL,
+    Cadena_UtilizaCentroCosto bit NULL
 )
 GO
 CREATE TABLE Nivel1 (
     Emp_Id int NOT NULL,
     Nivel1_Id int NOT NULL,
     Nivel1_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id)
+    PRIMARY KEY (Emp_Id, Nivel1_Id),
+    Nivel1_Email varchar(255) NULL,
+    Nivel1_Notificar bit NULL
 )
 GO
 CREATE TABLE Nivel2 (
@@ -559,7 +578,9 @@ CREATE TABLE Nivel2 (
     Nivel1_Id int NOT NULL,
     Nivel2_Id int NOT NULL,
     Nivel2_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id)
+    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id),
+    Nivel2_Email varchar(255) NULL,
+    Nivel2_Notificar bit NULL
 )
 GO
 CREATE TABLE Nivel3 (
@@ -568,7 +589,9 @@ CREATE TABLE Nivel3 (
     Nivel2_Id int NOT NULL,
     Nivel3_Id int NOT NULL,
     Nivel3_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id)
+    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id),
+    Nivel3_Email varchar(255) NULL,
+    Nivel3_Notificar bit NULL
 )
 GO
 CREATE TABLE Zona (

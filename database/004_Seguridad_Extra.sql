@@ -43,3 +43,15 @@ CREATE TABLE Seg_Codigo_Doble_Factor (
     Documento_Id varchar(50) NULL
 )
 GO
+
+-- 004_WELVAVEXSeguridad/src/TSegMenuOpcionesXPerfil.cs:38
+CREATE TABLE Seg_MenuOpciones (
+    Opcion_Nombre varchar(255) NULL,
+    Opcion_Imagen varchar(255) NULL,
+    Opcion_Validar bit NULL,
+    Consecutivo int NULL,
+    Modulo_Id int NULL,
+    Menu_Id int NULL,
+    Opcion_Id int NULL
+)
+GO

@@ -319,3 +319,32 @@ ALTER TABLE Vendedor ADD Vendedor_Nombre_Completo varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Activo bit NULL
 GO
+
+-- 006_WELVAVEXSAP/src/TAsientos.vb:126
+CREATE TABLE Cadena_Tipo_Asientos (
+    Tipo_Asiento_id int NULL,
+    Tipo_Asiento_Descripcion varchar(255) NULL,
+    Emp_id int NULL,
+    Cadena_id int NULL,
+    Tipo_Asiento_Def varchar(255) NULL
+)
+GO
+-- 006_WELVAVEXSAP/src/TCatalogo.vb:1678
+CREATE TABLE Categoria_Proveedor (
+    Categoria_id int NULL,
+    Emp_Id int NULL,
+    Categoria_Nombre varchar(255) NULL,
+    Categoria_Fec_Actualizacion datetime NULL
+)
+GO
+-- 006_WELVAVEXSAP/src/TDeposito.vb:65
+CREATE TABLE Deposito_Encargado (
+    Encargado_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    Encargado_Id int NULL,
+    Encargado_Tipo varchar(255) NULL,
+    Encargado_Identificacion varchar(255) NULL,
+    Encargado_Fec_Actualizacion datetime NULL,
+    Encargado_Activo bit NULL
+)
+GO

@@ -121,7 +121,17 @@ CREATE TABLE Articulo_x_Proveedor_Agencia (
     Prov_Id int NOT NULL,
     Agencia_Id int NOT NULL,
     AxPA_Costo float NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id)
+    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id),
+    AxPA_Bonificacion_Monto float NULL,
+    AxPA_Impuesto_Especifico float NULL,
+    AxPA_Monto_Estiba float NULL,
+    AxPA_Desc_Comercial int NULL,
+    AxPA_Desc_Financiero int NULL,
+    AxPA_Disponible bit NULL,
+    AxPA_Factor_Empaque float NULL,
+    AxPA_Fec_Actualizacion datetime NULL,
+    AxPA_Parte varchar(255) NULL,
+    AxPA_Precio_Maximo decimal(18,4) NULL
 )
 GO
 -- Prov_Def_Descuentos: discount definitions; DefDesc_Aplica_Fecha 1 = only within the dates of
@@ -131,7 +141,9 @@ CREATE TABLE Prov_Def_Descuentos (
     DefDesc_Id int NOT NULL,
     DefDesc_Nombre varchar(100) NULL,
     DefDesc_Aplica_Fecha bit NULL,
-    PRIMARY KEY (Emp_Id, DefDesc_Id)
+    PRIMARY KEY (Emp_Id, DefDesc_Id),
+    DefDesc_Aplica_Precio bit NULL,
+    DefDesc_Fec_Actualizacion datetime NULL
 )
 GO
 -- Articulo_Prov_Agencia_Descuento: the percentage of a definition for an article at an agency;
@@ -144,6 +156,7 @@ CREATE TABLE Articulo_Prov_Agencia_Descuento (
     DefDesc_Id int NOT NULL,
     Detalle_Porcentaje float NULL,
     Detalle_Fecha_Inicial varchar(8) NULL,
-    Detalle_Fecha_Final varchar(8) NULL
+    Detalle_Fecha_Final varchar(8) NULL,
+    Detalle_Fec_Actualizacion datetime NULL
 )
 GO

@@ -87,3 +87,31 @@ CREATE TABLE Seg_Bitacora_Ingreso (
     Bitacora_Fecha datetime NULL
 )
 GO
+
+-- 009_WELVAVEXRECURSOS/src/TRecurso.vb:659
+CREATE TABLE Recurso_Uso (
+    Uso_Nombre varchar(255) NULL,
+    Uso_Id int NULL,
+    Fec_Ult_Actualizacion datetime NULL
+)
+GO
+-- 009_WELVAVEXRECURSOS/src/TRecursoUso.vb:151
+CREATE TABLE Recurso_Uso_Relacion (
+    Uso_id int NULL,
+    Emp_id int NULL,
+    Recurso_id bigint NULL
+)
+GO
+CREATE TABLE Recurso_Bitacora_Detalle_Archivo (
+    Emp_id int NOT NULL,
+    Recurso_id int NOT NULL,
+    Consecutivo_id int NOT NULL,
+    Detalle_id int NOT NULL,
+    Archivo_id int NOT NULL,
+    Archivo_Observacion varchar(500) NULL,
+    Archivo_Ruta varchar(500) NULL,
+    Archivo_Nombre_Original varchar(255) NULL,
+    Archivo_Nombre_Almacenado varchar(255) NULL,
+    Archivo_Fecha datetime NULL
+)
+GO

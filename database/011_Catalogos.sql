@@ -144,7 +144,10 @@ CREATE TABLE Articulo (
     Articulo_Variable bit NOT NULL DEFAULT 0,
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id)
+    PRIMARY KEY (Emp_Id, Articulo_Id),
+    Articulo_Limite_Cantidad_Eco float NULL,
+    Equivalente_Id varchar(255) NULL,
+    Grupo_Obs_ID int NULL
 )
 GO
 CREATE TABLE Articulo_Info (
@@ -235,7 +238,10 @@ CREATE TABLE Articulo_Info (
     Articulo_Precio_Maximo decimal(18,4) NULL,
     Articulo_Precio_Maximo_Publico decimal(18,4) NULL,
     Articulo_Venta_Ecommerce bit NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id)
+    PRIMARY KEY (Emp_Id, Articulo_Id),
+    Suc_Id int NULL,
+    Suc_Nombre varchar(255) NULL,
+    Sustituto_Tipo varchar(255) NULL
 )
 GO
 CREATE TABLE Articulo_Equivalente (
@@ -449,4 +455,2101 @@ GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido1 varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido2 varchar(255) NULL
+GO
+
+-- Catalogos tables of 011 the catalog classes read and write (columns as the code names them).
+-- 011_WELVAVEXCatalogos/src/TAfiliadoParentesco.vb:44
+CREATE TABLE Afiliado_Parentesco (
+    Parentesco_Id int NULL,
+    Parentesco_Nombre varchar(255) NULL,
+    Parentesco_Titular bit NULL,
+    Parentesco_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAlmacenFiscal.vb:34
+CREATE TABLE Almacen_Fiscal (
+    Emp_id int NULL,
+    Almacen_Fiscal_Id int NULL,
+    Almacen_Fiscal_Nombre varchar(255) NULL,
+    Almacen_Fiscal_Direccion varchar(255) NULL,
+    Almacen_Fiscal_Telefono varchar(255) NULL,
+    Almacen_Fiscal_Fax varchar(255) NULL,
+    Almacen_Fiscal_Email varchar(255) NULL,
+    Almacen_Fiscal_Fec_Actualizacion datetime NULL,
+    Almacen_Fiscal_CodHacienda varchar(255) NULL,
+    Almacen_Fiscal_Activo bit NULL,
+    Almacen_Fiscal_Contacto varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloAtributo.vb:47
+CREATE TABLE Articulo_Atributo (
+    Emp_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Atributo_Id int NULL,
+    Variacion bit NULL,
+    Representar_Imagen bit NULL,
+    Fec_Actualizacion datetime NULL,
+    Articulo_Atributo_Id int IDENTITY(1,1) NOT NULL,
+    Nombre varchar(255) NULL,
+    Tipo varchar(255) NULL,
+    Tipo_Orden varchar(255) NULL,
+    Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloAtributoDetalle.vb:33
+CREATE TABLE Articulo_Atributo_Detalle (
+    Articulo_Atributo_Id int NULL,
+    Atributo_Detalle_Id int NULL,
+    Valor varchar(255) NULL,
+    Base bit NULL,
+    Fec_Actualizacion datetime NULL,
+    Articulo_Atributo_Detalle_Id int NULL,
+    Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloCaracteristicas.vb:45
+CREATE TABLE Articulo_Caracteristicas (
+    Emp_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Caract_Id int NULL,
+    Caract_Nombre varchar(255) NULL,
+    Caract_Orden int NULL,
+    Caract_Descripcion varchar(255) NULL,
+    Caract_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEspecificacionesXGrupos.vb:647
+CREATE TABLE Articulo_Espec_Custom (
+    Espec_Custom_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    Espec_Id int NULL,
+    Espec_Custom_Id int NULL,
+    Espec_Custom_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEspecificacionGrupo.vb:30
+CREATE TABLE articulo_especif_grupo (
+    Emp_Id int NULL,
+    GrupoEsp_Id int NULL,
+    GrupoEsp_Nombre varchar(255) NULL,
+    GrupoEsp_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEspecificacionesXGrupos.vb:62
+CREATE TABLE Articulo_Especif_x_Grupo (
+    Emp_Id int NULL,
+    GrupoEsp_Id int NULL,
+    Espec_Id int NULL,
+    GrupoEsp_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEspecificacionesXGrupos.vb:499
+CREATE TABLE Articulo_Especificacion (
+    ArtEsp_Valor varchar(255) NULL,
+    Emp_Id int NULL,
+    Espec_Id int NULL,
+    Espec_Custom_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    ArtEsp_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloGaleria.vb:73
+CREATE TABLE Articulo_Galeria (
+    Emp_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Nombre varchar(255) NULL,
+    Principal bit NULL,
+    Auto_Asocia bit NULL,
+    Fec_Actualizacion datetime NULL,
+    Articulo_Galeria_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TObservacionXGrupos.vb:310
+CREATE TABLE Articulo_Observ_Custom (
+    Emp_Id int NULL,
+    Observ_Custom_Nombre varchar(255) NULL,
+    Observ_Custom_Id int NULL,
+    Observ_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TObservacionXGrupos.vb:311
+CREATE TABLE Articulo_Observacion (
+    Observ_Id int NULL,
+    Emp_Id int NULL,
+    ArtObs_Valor varchar(255) NULL,
+    Articulo_id varchar(255) NULL,
+    Observ_Custom_Id int NULL,
+    ArtObs_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloPregFrecuentes.vb:34
+CREATE TABLE Articulo_PregFrecuentes (
+    Emp_Id int NULL,
+    PregFrec_id int NULL,
+    Articulo_Id varchar(255) NULL,
+    PregFrec_Descripcion varchar(255) NULL,
+    PregFrec_Orden int NULL,
+    PregFrec_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTemporada.vb:255
+CREATE TABLE Articulo_X_Temporada (
+    Emp_Id int NULL,
+    Temporada_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Articulo_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraAseguradora.vb:112
+CREATE TABLE Aseguradora_Bitacora_Detalle (
+    Detalle_Aprobado varchar(255) NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Bitacora_Id bigint NULL,
+    Articulo_Id varchar(255) NULL,
+    Aseguradora_Id bigint NULL,
+    Aseguradora_Bitacora_Solicitud_id bigint NULL,
+    Detalle_Id int NULL,
+    Detalle_Bitacora_Fecha datetime NULL,
+    Detalle_Precio float NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Cantidad_Caja float NULL,
+    Detalle_Uso_Continuo varchar(255) NULL,
+    Detalle_Total float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraAseguradora.vb:93
+CREATE TABLE Aseguradora_Bitacora_Encabezado (
+    Aseguradora_Bitacora_Estado varchar(255) NULL,
+    Aseguradora_Bitacora_Fecha_Respuesta datetime NULL,
+    Emp_id int NULL,
+    Suc_Id int NULL,
+    Caja_id int NULL,
+    Bitacora_Id bigint NULL,
+    Aseguradora_Bitacora_Solicitud_id bigint NULL,
+    Aseguradora_Id bigint NULL,
+    Aseguradora_Bitacora_Fecha datetime NULL,
+    Aseguradora_Bitacora_Afiliado bigint NULL,
+    Aseguradora_Bitacora_Pariente bigint NULL,
+    Aseguradora_Bitacora_Poliza bigint NULL,
+    Usuario_Id int NULL,
+    Aseguradora_Bitacora_Fecha_Envio datetime NULL,
+    Aseguradora_Bitacora_Modulo_Origen varchar(255) NULL,
+    Aseguradora_Bitacora_Aseguradora_Nombre varchar(255) NULL,
+    Aseguradora_Bitacora_Afiliado_Nombre varchar(255) NULL,
+    Aseguradora_Bitacora_Parentezco_Nombre varchar(255) NULL,
+    Consecutivo_Id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.2.vb:206
+CREATE TABLE Aseguradora_Poliza (
+    Poliza_Activa bit NULL,
+    Aseguradora_Id int NULL,
+    Poliza_Nombre varchar(255) NULL,
+    Usuario_Id int NULL,
+    Poliza_Fecha_Inicia datetime NULL,
+    Poliza_Fecha_Finaliza datetime NULL,
+    Poliza_Monto_Minimo float NULL,
+    Poliza_Monto_Maximo float NULL,
+    Poliza_Numero varchar(255) NULL,
+    Poliza_Porc_Copago float NULL,
+    Poliza_Solicita_Copago_PV bit NULL,
+    Poliza_Digita_Afiliado bit NULL,
+    Poliza_Fec_Actualizacion datetime NULL,
+    Poliza_Tipo_Copago smallint NULL,
+    Aseguradora_Poliza_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAseguradoraXCadena.vb:40
+CREATE TABLE Aseguradora_x_Cadena (
+    Aseguradora_Id int NULL,
+    Cadena_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Fec_Actualizacion datetime NULL,
+    Aseguradora_x_Cadena_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAseguradoraXCadenaAdmSeguro.vb:36
+CREATE TABLE Aseguradora_x_Cadena_AdmSeguro (
+    Aseguradora_Id int NULL,
+    Cadena_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Comision float NULL,
+    Fec_Actualizacion datetime NULL,
+    Aseguradora_x_Cadena_AdmSeguro_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloAtributo.vb:299
+CREATE TABLE Atributo (
+    Tipo varchar(255) NULL,
+    Nombre varchar(255) NULL,
+    Atributo_Id int IDENTITY(1,1) NOT NULL,
+    Tipo_Orden varchar(255) NULL,
+    Emp_Id int NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloAtributoDetalle.vb:336
+CREATE TABLE Atributo_Detalle (
+    Nombre varchar(255) NULL,
+    Atributo_Detalle_Id int IDENTITY(1,1) NOT NULL,
+    Atributo_Id int NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAutorizadorTarjeta.vb:423
+CREATE TABLE Autorizador_Errores (
+    Autorizador_Id int NULL,
+    Autorizador_Error_Id int NULL,
+    Autorizador_Error_Mensaje varchar(255) NULL,
+    Emp_Id int NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAutorizadorServicioBitacora.vb:32
+CREATE TABLE Autorizador_Servicio_Bitacora (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
+    Autorizador_Id int NULL,
+    Bitacora_Referencia varchar(255) NULL,
+    Servicio_Id int NULL,
+    Bitacora_Usuario varchar(255) NULL,
+    Bitacora_CodigoInterno varchar(255) NULL,
+    Bitacora_Monto float NULL,
+    Bitacora_CodigoRespuesta varchar(255) NULL,
+    Bitacora_Autorizacion varchar(255) NULL,
+    Bitacora_ImpresionTicket varchar(255) NULL,
+    Bitacora_Mensaje1 varchar(255) NULL,
+    Bitacora_Mensaje2 varchar(255) NULL,
+    Bitacora_Estado varchar(255) NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_Fecha_Respuesta datetime NULL,
+    Servicio_Codigo_Externo varchar(255) NULL,
+    Caja_Id_Inicial int NULL,
+    Factura_Servicio_Externo int NULL,
+    Bitacora_Origen varchar(255) NULL,
+    Bitacora_Fecha_Respuesta_Autorizador datetime NULL,
+    Bitacora_Operador varchar(255) NULL,
+    Bitacora_Id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAutorizadorServicioXServicio.vb:35
+CREATE TABLE Autorizador_Servicio_x_Servicio (
+    Emp_Id int NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    AxS_Codigo_Origen varchar(255) NULL,
+    AxS_Articulo_Id varchar(255) NULL,
+    AxS_Monto float NULL,
+    AxS_Comision float NULL,
+    AxS_Server varchar(255) NULL,
+    AxS_Port int NULL,
+    AxS_SubTipo int NULL,
+    AxS_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/WELVAVEX.Catalogos.TAutorizadorTarjetaOperacion.vb:42
+CREATE TABLE Autorizador_Tarjeta_Operacion (
+    Tarjeta_Operacion_Nombre varchar(255) NULL,
+    Tarjeta_Operacion_Activo bit NULL,
+    Tarjeta_Operacion_Fec_Actualizacion datetime NULL,
+    Emp_Id int NULL,
+    Autorizador_Id int NULL,
+    Tarjeta_Operacion_Id varchar(255) NULL,
+    Tarjeta_Operacion_Orden int NULL,
+    Tarjeta_Operacion_Ejecucion_Automatica bit NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAutorizadorTarjetaRespuesta.vb:33
+CREATE TABLE Autorizador_Tarjeta_Respuesta (
+    Emp_id int NULL,
+    Autorizador_Id int NULL,
+    Tarjeta_Respuesta_id varchar(255) NULL,
+    Tarjeta_Respuesta_Nombre varchar(255) NULL,
+    Tarjeta_Respuesta_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTarjeta.vb:374
+CREATE TABLE Autorizador_X_Caja (
+    Emp_Id int NULL,
+    Autorizador_Id int NULL,
+    Suc_id int NULL,
+    Caja_id int NULL,
+    AxC_Caja_Terminal varchar(255) NULL,
+    Tarjeta_Operacion_Id varchar(255) NULL,
+    AxC_Caja_Codigo varchar(255) NULL,
+    AxC_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTarjeta.vb:317
+CREATE TABLE Autorizador_x_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Autorizador_Id int NULL,
+    AxS_Sucursal_Codigo varchar(255) NULL,
+    AxS_Fec_Actualizacion datetime NULL,
+    AxS_NumeroSession varchar(255) NULL,
+    AxS_VerificadorActivo bit NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraPrecios.vb:156
+CREATE TABLE AXS_Bitacora_Precio_Detalle (
+    Suc_Id int NULL,
+    Emp_Id int NULL,
+    Bitacora_Id bigint NULL,
+    Articulo_Id varchar(255) NULL,
+    Detalle_Id int NULL,
+    Articulo_Margen float NULL,
+    Articulo_Precio float NULL,
+    Articulo_Precio1_Ant float NULL,
+    Articulo_Precio2_Ant float NULL,
+    Articulo_Precio3_Ant float NULL,
+    Articulo_Precio4_Ant float NULL,
+    Articulo_Precio5_Ant float NULL,
+    Articulo_Precio6_Ant float NULL,
+    Articulo_Precio1 float NULL,
+    Articulo_Precio2 float NULL,
+    Articulo_Precio3 float NULL,
+    Articulo_Precio4 float NULL,
+    Articulo_Precio5 float NULL,
+    Articulo_Precio6 float NULL,
+    Articulo_Margen1_Ant float NULL,
+    Articulo_Margen2_Ant float NULL,
+    Articulo_Margen3_Ant float NULL,
+    Articulo_Margen4_Ant float NULL,
+    Articulo_Margen5_Ant float NULL,
+    Articulo_Margen6_Ant float NULL,
+    Articulo_Margen1 float NULL,
+    Articulo_Margen2 float NULL,
+    Articulo_Margen3 float NULL,
+    Articulo_Margen4 float NULL,
+    Articulo_Margen5 float NULL,
+    Articulo_Margen6 float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraPrecios.vb:59
+CREATE TABLE AXS_Bitacora_Precio_Encabezado (
+    Emp_Id int NULL,
+    Bitacora_Id bigint NULL,
+    Usuario_Id bigint NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_XML varchar(255) NULL,
+    Bitacora_Estado varchar(255) NULL,
+    Bitacora_Fecha_Reversion datetime NULL,
+    Bitacora_Usuario_Reversion int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBancoCuentaDeposito.vb:60
+CREATE TABLE Banco_Cuenta_Deposito (
+    Emp_Id int NULL,
+    Banco_id int NULL,
+    Cuenta_Id int NULL,
+    Cuenta_Nombre varchar(255) NULL,
+    Cuenta_Nombre_Comercial varchar(255) NULL,
+    Cuenta_Cedula_Juridica varchar(255) NULL,
+    Cuenta_Numero varchar(255) NULL,
+    Cuenta_Numero_Cuenta_Cliente varchar(255) NULL,
+    Cuenta_Numero_IBAN varchar(255) NULL,
+    Codigo_Interfaz varchar(255) NULL,
+    Cuenta_Activa bit NULL,
+    Cuenta_Fec_Actualizacion datetime NULL,
+    Banco_Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraImpresionMovil.vb:169
+CREATE TABLE Bitacora_Consulta_Articulo_Movil (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Tipo_Registro varchar(255) NULL,
+    Bitacora_Fecha_Registra datetime NULL,
+    Bitacora_Usuario_Login varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraImpresionMovil.vb:32
+CREATE TABLE Bitacora_Despacho_Factura (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Factura_Id varchar(255) NULL,
+    Centro_Id int NULL,
+    Bitacora_Resultado bit NULL,
+    Bitacora_Descripcion varchar(255) NULL,
+    Bitacora_Fecha_Crea datetime NULL,
+    Bitacora_Usuario_Crea int NULL,
+    TipoDoc_Id int NULL,
+    Caja_Id int NULL,
+    Tipo_Factura_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraGeneral.vb:34
+CREATE TABLE Bitacora_General (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Caja_Id int NULL,
+    TipoDoc_Id int NULL,
+    Documento_Id bigint NULL,
+    Usuario_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Bitacora_Tipo varchar(255) NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_Dato1 varchar(255) NULL,
+    Bitacora_Dato2 varchar(255) NULL,
+    Bitacora_Dato3 varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBitacoraProceso.vb:31
+CREATE TABLE Bitacora_Proceso (
+    Modulo_Id int NULL,
+    Menu_Id int NULL,
+    Menu_Nombre varchar(255) NULL,
+    Usuario_Id int NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_XML varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCadenaImagen.vb:28
+CREATE TABLE Cadena_Imagen (
+    Emp_Id int NULL,
+    Cadena_Id int NULL,
+    Imagen_Path varchar(255) NULL,
+    Imagen_Fec_Actualizacion datetime NULL,
+    Imagen_Id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTarjeta_Cuenta_Conta.vb:43
+CREATE TABLE Cadena_Tarjeta_Cuenta_Conta (
+    Tarjeta_Cuenta_Conta varchar(255) NULL,
+    Tarjeta_Cuenta_Nombre varchar(255) NULL,
+    Tarjeta_Fecha_Modifica datetime NULL,
+    Tarjeta_Usuario_Modifica bigint NULL,
+    Tarjeta_Fec_Actualizacion datetime NULL,
+    Emp_id int NULL,
+    Cadena_id int NULL,
+    Tarjeta_id int NULL,
+    Tarjeta_Fecha_Crea datetime NULL,
+    Tarjeta_Usuario_Crea bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCajaAutonoma.vb:28
+CREATE TABLE Caja_Autonoma (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Autorizador_Id int NULL,
+    Tarjeta_Operacion_Id varchar(255) NULL,
+    Tarjeta_Id int NULL,
+    Usuario_Id int NULL,
+    Usuario_Password varchar(255) NULL,
+    Caja_Autonoma_Facturacion_Pago varchar(255) NULL,
+    Caja_Autonoma_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCampoCustom.vb:46
+CREATE TABLE Campo_Custom (
+    Emp_Id int NULL,
+    Tabla_Id int NULL,
+    Campo_Id int NULL,
+    Campo_Nombre varchar(255) NULL,
+    Campo_Tipo int NULL,
+    Campo_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCampoCustom.vb:405
+CREATE TABLE Campo_Custom_Predefinido (
+    Tabla_Id int NULL,
+    Campo_Id int NULL,
+    Predefinido_Id int NULL,
+    Predefinido_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    Predefinido_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCaracteristicaGrupo.vb:28
+CREATE TABLE Caracteristica_Grupo (
+    Emp_Id int NULL,
+    CaracterGrupo_Nombre varchar(255) NULL,
+    CaracterGrupo_Orden int NULL,
+    Usuario_Id int NULL,
+    Fecha_Ultima_Actualizacion datetime NULL,
+    CaracterGrupo_Id int IDENTITY(1,1) NOT NULL,
+    CaracterGrupo_Imagen varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCaracteristicaSubGrupo.vb:37
+CREATE TABLE Caracteristica_SubGrupo (
+    CaracterGrupo_Id int NULL,
+    CaracterSubGrupo_Nombre varchar(255) NULL,
+    CaracterSubGrupo_Descripcion varchar(255) NULL,
+    CaracterSubGrupo_ElegirMultiple bit NULL,
+    CaracterSubGrupo_Orden int NULL,
+    Usuario_Id int NULL,
+    Fecha_Ultima_Actualizacion datetime NULL,
+    CaracterSubGrupo_Id int IDENTITY(1,1) NOT NULL,
+    CaracterSubGrupo_Imagen varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCaracteristicaSubGrupoDetalle.vb:31
+CREATE TABLE Caracteristica_SubGrupo_Detalle (
+    CaracterSubGrupo_Id int NULL,
+    CaracterSubGrupoDet_Nombre varchar(255) NULL,
+    CaracterSubGrupoDet_Descripcion varchar(255) NULL,
+    CaracterSubGrupoDet_Orden int NULL,
+    Usuario_Id int NULL,
+    Fecha_Ultima_Actualizacion datetime NULL,
+    CaracterSubGrupoDet_Id int IDENTITY(1,1) NOT NULL,
+    CaracterSubGrupoDet_Imagen varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCaracteristicaXArticulo.vb:65
+CREATE TABLE Caracteristica_x_Articulo (
+    Articulo_Id varchar(255) NULL,
+    CaracterSubGrupoDet_Id int NULL,
+    Emp_Id int NULL,
+    Usuario_Id int NULL,
+    Fecha_Ultima_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.16.vb:354
+CREATE TABLE Carga_Masiva_Precio_Detalle (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Precios_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Detalle_Precio1 float NULL,
+    Detalle_Precio2 float NULL,
+    Detalle_Precio3 float NULL,
+    Detalle_Precio4 float NULL,
+    Detalle_Precio5 float NULL,
+    Detalle_Precio6 float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.16.vb:329
+CREATE TABLE Carga_Masiva_Precio_Encabezado (
+    Precios_Id int IDENTITY(1,1) NOT NULL,
+    Emp_Id int NULL,
+    Usuario_Id int NULL,
+    Carga_Masiva_Fecha datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCategoriaArticuloEcommerce.vb:38
+CREATE TABLE Categoria_Articulo_Ecommerce (
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    Categoria_Nombre varchar(255) NULL,
+    Categoria_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCediTipoInterfaz.vb:33
+CREATE TABLE CEDI_Tipo_Interfaz (
+    Emp_Id int NULL,
+    Interfaz_Nombre varchar(255) NULL,
+    Interfaz_Id varchar(255) NULL,
+    Interfaz_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCentroDespacho.vb:47
+CREATE TABLE Centro_Despacho (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Centro_Id bigint NULL,
+    Centro_Nombre varchar(255) NULL,
+    Centro_Responsable varchar(255) NULL,
+    Centro_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCentroDespacho.vb:255
+CREATE TABLE Centro_Despacho_Bodega (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Centro_Id bigint NULL,
+    Bodega_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSincronizacionTablas.vb:190
+CREATE TABLE Chat_Sincroniza_Tablas (
+    Error_Mensaje varchar(255) NULL,
+    Tabla_Origen_Nombre varchar(255) NULL,
+    Tabla_Orden int NULL,
+    Tabla_Origen_Llaves varchar(255) NULL,
+    Tabla_Origen_Filtro varchar(255) NULL,
+    Tabla_Maximo varchar(255) NULL,
+    Tabla_Nombre_Consecutivo varchar(255) NULL,
+    Tabla_Join1_Nombre varchar(255) NULL,
+    Tabla_Join1_Llaves varchar(255) NULL,
+    Tabla_Join1_Filtro varchar(255) NULL,
+    Tabla_Join2_Nombre varchar(255) NULL,
+    Tabla_Join2_Llaves varchar(255) NULL,
+    Tabla_Join2_Filtro varchar(255) NULL,
+    Tabla_Destino_Nombre varchar(255) NULL,
+    Tabla_Destino_Delete varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSincronizacionTablas.vb:387
+CREATE TABLE Chat_Sincroniza_Tablas_Sucursal (
+    Tabla_Fec_Sincroniza varchar(255) NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Tabla_Nombre varchar(255) NULL,
+    Tabla_Consecutivo varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TClienteFrecuenteCanje.vb:90
+CREATE TABLE Cliente_Frecuente_Canje (
+    Emp_Id int NULL,
+    CF_Id int NULL,
+    Articulo_Canje_Id varchar(255) NULL,
+    Articulo_Canje_Puntos int NULL,
+    Articulo_Canje_Monto float NULL,
+    Articulo_Canje_Disponible bit NULL,
+    CF_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCFTarjetaActiva.vb:60
+CREATE TABLE Cliente_Frecuente_Tarjeta_Activa (
+    Emp_Id int NULL,
+    CF_Tarjeta_Id varchar(255) NULL,
+    CF_Tarjeta_Descripcion varchar(255) NULL,
+    CF_Tarjeta_Fecha_Activacion datetime NULL,
+    CF_Tarjeta_Desde bigint NULL,
+    CF_Tarjeta_Hasta bigint NULL,
+    CF_Tarjeta_Fec_Actualizacion datetime NULL,
+    CF_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TClienteTipoObservacion.vb:29
+CREATE TABLE Cliente_Tipo_Observacion (
+    Emp_Id int NULL,
+    Cliente_Id int NULL,
+    Tipo_Id int NULL,
+    Cliente_Tipo_Obser_Tipo varchar(255) NULL,
+    GrupoObs_Id int NULL,
+    Cliente_Tipo_Obser_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TClienteXArticulo.vb:35
+CREATE TABLE Cliente_X_Articulo (
+    Emp_Id int NULL,
+    Cliente_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    CxA_Estado varchar(255) NULL,
+    CxA_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCodigoArea.vb:50
+CREATE TABLE Codigo_Area (
+    Emp_Id int NULL,
+    Codigo_Id int NULL,
+    Codigo_Nombre_Pais varchar(255) NULL,
+    Codigo_Defecto bit NULL,
+    Codigo_Fecha_Actualizacion datetime NULL,
+    Codigo_Activo bit NULL,
+    Codigo_Usuario_Modifica int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCodigosDepartamentosGT.vb:35
+CREATE TABLE Codigos_Departamentos_GT (
+    Dpto_id int NULL,
+    Dpto_CantMunicipios varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TComision.vb:92
+CREATE TABLE COMI_Comision_X_Sucursal (
+    Emp_id int NULL,
+    Comision_id int NULL,
+    Suc_id int NULL,
+    Comision_Fec_Actualizacion datetime NULL,
+    Comision_Rango_Minimo float NULL,
+    Comision_Rango_Maximo float NULL,
+    Porcentaje float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TComision.vb:98
+CREATE TABLE COMI_Comision_X_Vendedor (
+    Emp_id int NULL,
+    Comision_id int NULL,
+    Suc_id int NULL,
+    Vendedor_Id int NULL,
+    Porcentaje_Contado float NULL,
+    Porcentaje_Credito float NULL,
+    Vendedor_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TComisionRango.vb:60
+CREATE TABLE Comision_Rango (
+    Emp_Id int NULL,
+    Rango_Id int NULL,
+    Comision_Valor_Incial float NULL,
+    Comision_Valor_Final float NULL,
+    Comision_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TComisionRango.vb:277
+CREATE TABLE Comision_Utilidad (
+    Emp_Id int NULL,
+    Rango_Id int NULL,
+    Categoria_Id int NULL,
+    Comision_Porcentaje float NULL,
+    Comision_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCompetidor.vb:37
+CREATE TABLE Competidor (
+    Emp_Id int NULL,
+    Competidor_Id int NULL,
+    Competidor_Nombre varchar(255) NULL,
+    Competidor_Activo varchar(255) NULL,
+    Competidor_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TConvenio.vb:40
+CREATE TABLE Convenio (
+    Emp_Id int NULL,
+    Convenio_Nombre varchar(255) NULL,
+    Convenio_Activo bit NULL,
+    Usuario_Id int NULL,
+    GrupoObs_Id int NULL,
+    Convenio_Porc_Copago float NULL,
+    Convenio_Imprime_Ticket bit NULL,
+    Convenio_Solicita_Copago_PV bit NULL,
+    Convenio_Fecha_Inicia datetime NULL,
+    Convenio_Fecha_Finaliza datetime NULL,
+    Convenio_Solicita_Cuotas bit NULL,
+    Convenio_Monto_Minimo float NULL,
+    Convenio_Cantidad_Maxima_Cuotas int NULL,
+    Convenio_Valida_Maximo_Afiliado bit NULL,
+    Convenio_Digita_Afiliado bit NULL,
+    Convenio_Requiere_Articulo bit NULL,
+    Convenio_Permite_Exceder_Monto_Mensual bit NULL,
+    Convenio_Fec_Actualizacion datetime NULL,
+    Convenio_Copago_Desc_Financiero bit NULL,
+    Convenio_Acumula_Monedero bit NULL,
+    Convenio_Formula_Copago int NULL,
+    Convenio_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.2.vb:191
+CREATE TABLE Convenio_x_Articulo (
+    Convenio_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Usuario_Id int NULL,
+    ArticuloCon_Fec_Actualizacion datetime NULL,
+    Aseguradora_Poliza_Articulo_Id varchar(50) NULL,
+    Convenio_x_Articulo_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TConvenioXCadena.vb:26
+CREATE TABLE Convenio_x_Cadena (
+    Convenio_Id int NULL,
+    Cadena_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Convenio_Fec_Actualizacion datetime NULL,
+    Convenio_x_Cadena_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCredomaticBitacora.vb:36
+CREATE TABLE Credomatic_Bitacora_DLL (
+    Autorizador_Id int NULL,
+    Operacion_Id int NULL,
+    IpAddress varchar(255) NULL,
+    Usuario_Id int NULL,
+    Type varchar(255) NULL,
+    Time varchar(255) NULL,
+    NumberCard varchar(255) NULL,
+    Amount decimal(18,4) NULL,
+    Order_Id varchar(255) NULL,
+    Transaction_Id bigint NULL,
+    Estado varchar(255) NULL,
+    Bitacora_Fec_Actualizacion datetime NULL,
+    Hash varchar(255) NULL,
+    Response int NULL,
+    Response_Text varchar(255) NULL,
+    Response_Code int NULL,
+    Auth_Code varchar(255) NULL,
+    Transaction_Identifier varchar(255) NULL,
+    Approved bit NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticulo.18.vb:36
+CREATE TABLE CU_Cola_Articulo (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Cola_Insertar bit NULL,
+    Cola_Activo bit NULL,
+    Cola_Margen1 float NULL,
+    Cola_Margen2 float NULL,
+    Cola_Margen3 float NULL,
+    Cola_Margen4 float NULL,
+    Cola_Margen5 float NULL,
+    Cola_Margen6 float NULL,
+    Cola_Precio1 float NULL,
+    Cola_Precio2 float NULL,
+    Cola_Precio3 float NULL,
+    Cola_Precio4 float NULL,
+    Cola_Precio5 float NULL,
+    Cola_Precio6 float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.6.vb:88
+CREATE TABLE CX_Tabla (
+    Tabla_Nombre varchar(255) NULL,
+    BD_id int NULL,
+    Tabla_id int NULL,
+    Tabla_Llave varchar(255) NULL,
+    Tabla_Orden int NULL,
+    Tabla_Descripcion varchar(255) NULL,
+    Tabla_Hoja_XLS varchar(255) NULL,
+    Tabla_Cargar bit NULL,
+    Tabla_Conjunto int NULL,
+    Tabla_Inactiva_Identity bit NULL,
+    Tabla_Titulo varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.6.vb:84
+CREATE TABLE cx_Tabla_columna (
+    columna_nombre_tabla varchar(255) NULL,
+    columna_tipo varchar(255) NULL,
+    columna_largo varchar(255) NULL,
+    columna_valorxdefecto datetime NULL,
+    bd_id int NULL,
+    tabla_id int NULL,
+    columna_cargar varchar(255) NULL,
+    columna_orden varchar(255) NULL,
+    Columna_Nombre_XLS varchar(255) NULL,
+    Columna_Descripcion varchar(255) NULL,
+    Columna_Tipo_Usuario varchar(255) NULL,
+    Columna_Validar_Contenido varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCargaXTabla.20.vb:27
+CREATE TABLE CX_Tabla_Dependencia (
+    Tabla_Dep_Nombre varchar(255) NULL,
+    Tabla_Dep_LLave varchar(255) NULL,
+    BD_id int NULL,
+    Tabla_id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TDataMatrix.vb:353
+CREATE TABLE Datamatrix_Transito (
+    Datamatrix_Fecha_Vence datetime NULL,
+    Articulo_Id varchar(255) NULL,
+    Datamatrix_Lote varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TDataMatrix.vb:347
+CREATE TABLE Datamatrix_Trazabilidad (
+    Lote_Fecha_Vence datetime NULL,
+    Articulo_Id varchar(255) NULL,
+    Lote_Id varchar(50) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TDiagnostico.vb:44
+CREATE TABLE Diagnostico (
+    Emp_id int NULL,
+    Diagnostico_Id varchar(255) NULL,
+    Diagnostico_Nombre varchar(255) NULL,
+    Diagnostico_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TErrorMsg.vb:30
+CREATE TABLE Error_Msg (
+    Error_MSG varchar(255) NULL,
+    Error_Fecha datetime NULL,
+    Error_Tipo varchar(255) NULL,
+    Modulo_id int NULL,
+    Emp_id int NULL,
+    Suc_id int NULL,
+    Caja_id int NULL,
+    Error_Maquina varchar(255) NULL,
+    Error_id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEvento.vb:58
+CREATE TABLE Evento_Encabezado (
+    Emp_id int NULL,
+    Evento_id bigint NULL,
+    Evento_Tipo_id int NULL,
+    Cliente_id bigint NULL,
+    Evento_Cliente_Nombre varchar(255) NULL,
+    Evento_Cliente_Identificacion varchar(255) NULL,
+    Evento_Descripcion varchar(255) NULL,
+    Evento_Cliente_Email varchar(255) NULL,
+    Evento_Cliente_Telefono_Movil varchar(255) NULL,
+    Evento_Cliente_Telefono_Casa varchar(255) NULL,
+    Evento_Cliente_Telefono_Fax varchar(255) NULL,
+    Evento_Cliente_Telefono_Trabajo varchar(255) NULL,
+    Evento_Cliente_Telefono_Trabajo_Ext varchar(255) NULL,
+    Evento_Fecha datetime NULL,
+    Evento_Estado varchar(255) NULL,
+    Suc_id_Crea int NULL,
+    Usuario_id_Crea int NULL,
+    Evento_Fecha_Creacion datetime NULL,
+    Suc_id_Actualiza int NULL,
+    Usuario_id_Actualiza int NULL,
+    Evento_Fecha_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEventoTipo.vb:32
+CREATE TABLE Evento_Tipo (
+    Emp_id int NULL,
+    Evento_Tipo_Id int NULL,
+    Evento_Nombre varchar(255) NULL,
+    Fecha_Ultima_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursal.14.vb:142
+CREATE TABLE Exp_Control_Monitoreo (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Monitoreo varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFacturaObservacionArchivo.vb:45
+CREATE TABLE Factura_Observacion_Archivo (
+    Emp_Id int NULL,
+    Archivo_Orden int NULL,
+    Archivo_Tipo int NULL,
+    Archivo_Valor varchar(255) NULL,
+    Archivo_Tamano int NULL,
+    Archivo_Fec_Actualizacion datetime NULL,
+    Observ_Archivo_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TClienteTipoObservacion.vb:146
+CREATE TABLE Factura_Observacion_Grupo (
+    GrupoObs_Id int NULL,
+    GrupoObs_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    GrupoObs_Preventa bit NULL,
+    GrupoObs_Tipo varchar(255) NULL,
+    GrupoObs_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TObservacionXGrupos.vb:58
+CREATE TABLE Factura_Observacion_x_Grupo (
+    GrupoObs_Fec_Actualizacion datetime NULL,
+    Emp_Id int NULL,
+    Observ_Id int NULL,
+    GrupoObs_Id int NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFEActividadEconomica.vb:27
+CREATE TABLE FE_Actividad_Economica (
+    Emp_Id int NULL,
+    Actividad_Id varchar(255) NULL,
+    Actividad_Nombre varchar(255) NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TDataMatrix.vb:274
+CREATE TABLE Formato_DataMatrix_Detalle (
+    Id_Formato int NULL,
+    Identificador varchar(255) NULL,
+    Contenido varchar(255) NULL,
+    Cantidad_Caracteres int NULL,
+    Orden int NULL,
+    Rellenar_Ceros_Izquierda bit NULL,
+    Cantidad_Caracteres_Exacta bit NULL,
+    Identificador_Siguiente varchar(255) NULL,
+    Emp_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TDataMatrix.vb:122
+CREATE TABLE Formato_DataMatrix_Encabezado (
+    Id_Formato int NULL,
+    Descripcion_Formato varchar(255) NULL,
+    Formato_Interno bit NULL,
+    Emp_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFormatoIdentificacion.vb:58
+CREATE TABLE formato_identificacion (
+    Emp_id int NULL,
+    Formato_id int NULL,
+    Formato_Nombre varchar(255) NULL,
+    Formato_Codigo_Interfaz varchar(255) NULL,
+    Formato_Dato varchar(255) NULL,
+    Formato_Extranjero bit NULL,
+    Formato_Fec_Actualiza datetime NULL,
+    Formato_Validar_API varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TImpuesto.vb:403
+CREATE TABLE Gasto_Impuesto (
+    Emp_Id int NULL,
+    Impuesto_Id int NULL,
+    Gasto_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TGLN.vb:45
+CREATE TABLE GLN (
+    Emp_Id int NULL,
+    GLN_Id varchar(255) NULL,
+    Nivel1_Id int NULL,
+    Nivel2_Id int NULL,
+    Nivel3_Id int NULL,
+    GLN_Descripcion varchar(255) NULL,
+    GLN_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TImagenFS.vb:61
+CREATE TABLE Imagen_FS (
+    Id int IDENTITY(1,1) NOT NULL,
+    Consecutivo int NULL,
+    Emp_Id int NULL,
+    Usuario_Id int NULL,
+    Imagen varbinary(max) NULL,
+    Fecha datetime NULL,
+    Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCaja.vb:455
+CREATE TABLE Inv_Bitacora_Cambio_Num_Factura (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Bitacora_Id bigint NULL,
+    Bitacora_Fecha datetime NULL,
+    Usuario_Id int NULL,
+    Bitacora_Numero_Original varchar(255) NULL,
+    Bitacora_Numero_Cambio bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEmpaque.vb:425
+CREATE TABLE Inv_Cola_Empaque (
+    Emp_Id int NULL,
+    Empaque_Codigo varchar(255) NULL,
+    Suc_Origen int NULL,
+    Suc_Destino int NULL,
+    Documento varchar(255) NULL,
+    SubDocumento varchar(255) NULL,
+    Tipo_Documento int NULL,
+    Estado varchar(255) NULL,
+    Cola_Fecha datetime NULL,
+    Usuario_Id_Aplica int NULL,
+    Comentario varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TConteoDiasNoContar.vb:36
+CREATE TABLE Inv_Conteo_DiasNoContar (
+    Emp_id int NULL,
+    NoCont_Dia int NULL,
+    NoCont_Mes int NULL,
+    Mes int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TEmpaque.vb:338
+CREATE TABLE Inv_Despacho_Detalle_Empaque (
+    Pedido_Id int NULL,
+    Emp_Id int NULL,
+    CEDI_Id int NULL,
+    Suc_Id int NULL,
+    SubPedido_Id bigint NULL,
+    Empaque_Codigo varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TImpresor_PickinList.vb:32
+CREATE TABLE Inv_Impresor_PickinList (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Impresor_Id int NULL,
+    Impresor_Nombre varchar(255) NULL,
+    Impresor_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArchivo.vb:273
+CREATE TABLE Inv_Pedido_Web_Detalle (
+    Emp_Id int NULL,
+    PedidoWeb_id bigint NULL,
+    Suc_Id int NULL,
+    Detalle_id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Fec_Transaccion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TKiosco.vb:51
+CREATE TABLE Kiosco (
+    Kiosco_Id int NULL,
+    Kiosco_Nombre varchar(255) NULL,
+    Kiosco_Tipo_Id int NULL,
+    Kiosco_Fecha_Ult_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TKiosco.vb:304
+CREATE TABLE Kiosco_Imagenes (
+    Kiosco_Id int NULL,
+    Imagen_Path varchar(255) NULL,
+    Imagen_Activa bit NULL,
+    Imagen_Uso varchar(255) NULL,
+    Imagen_Fec_Actualizacion datetime NULL,
+    Imagen_Id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTipoKiosco.vb:39
+CREATE TABLE Kiosco_Tipo (
+    Kiosco_Tipo_Nombre varchar(255) NULL,
+    Kiosco_Tipo_Fecha_Ult_Actualizacion datetime NULL,
+    Kiosco_Tipo_Id int NULL,
+    Emp_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TKiosco.vb:326
+CREATE TABLE Kiosco_Video_FS (
+    Kiosco_Id int NULL,
+    Id int NULL,
+    Consecutivo int NULL,
+    Video varbinary(max) NULL,
+    Video_Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TKiosco.vb:348
+CREATE TABLE Kiosco_x_Sucursal (
+    Kiosco_Id int NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Kiosko_Fec_Ult_Actualizacion datetime NULL,
+    Kiosco_Terminal varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursal.8.vb:196
+CREATE TABLE LDCOM_Alerta_x_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TLDControlDBLocal.vb:39
+CREATE TABLE LDControlDBLocal (
+    Control_Id int NULL,
+    Control_Version int NULL,
+    Control_Orden int NULL,
+    Control_SQL varchar(255) NULL,
+    Emp_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TLDControlDBLocal.vb:198
+CREATE TABLE LDControlDBLocalAutomatico (
+    Control_Id int NULL,
+    Consecutivo int NULL,
+    Script varchar(255) NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMarcaComercialxCadena.vb:36
+CREATE TABLE Marca_Comercial_x_Cadena (
+    Marca_Comercial_Id int NULL,
+    Cadena_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Fec_Actualizacion datetime NULL,
+    Marca_Comercial_x_Cadena_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMarcaComercialxSucursal.vb:123
+CREATE TABLE Marca_Comercial_x_Sucursal (
+    Marca_Comercial_x_Sucursal_Id bigint IDENTITY(1,1) NOT NULL,
+    Marca_Comercial_Id bigint NULL,
+    Suc_Id int NULL,
+    Marca_Principal bit NULL,
+    Marca_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoCobroAdministrativo.vb:335
+CREATE TABLE Monedero_Cobro_Administrativo_Detalle (
+    Emp_Id int NULL,
+    Monedero_Id int NULL,
+    Cobro_Id int NULL,
+    Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoXCadena.vb:31
+CREATE TABLE Monedero_Plan_x_Cadena (
+    Monedero_Id int NULL,
+    Cadena_Id int NULL,
+    Cliente_Id int NULL,
+    Usuario_Id int NULL,
+    Fec_Actualizacion datetime NULL,
+    Aseguradora_Id int NULL,
+    Monedero_Plan_x_Cadena_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoTarjetaActiva.vb:27
+CREATE TABLE Monedero_Tarjetas_Activas (
+    Emp_Id int NULL,
+    MonederoAct_Id int NULL,
+    MonederoAct_Desc varchar(255) NULL,
+    MonederoAct_Ingreso datetime NULL,
+    MonederoAct_Desde int NULL,
+    MonederoAct_Hasta int NULL,
+    MonederoAct_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoTarjeta.vb:878
+CREATE TABLE Monedero_Tarjetas_Mov_Histo_Temporal (
+    Mov_Acumula varchar(255) NULL,
+    Emp_Id int NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Factura_Fecha_Doc_Origen datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoWSBitacora.vb:35
+CREATE TABLE Monedero_WS_Bitacora (
+    Emp_Id int NULL,
+    TipoDoc_id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Documento_Id int NULL,
+    Documento_Tipo varchar(255) NULL,
+    Detalle_Id int NULL,
+    MonederoTarj_id varchar(255) NULL,
+    Monedero_WS_Fecha datetime NULL,
+    Monedero_WS_Consecutivo varchar(255) NULL,
+    Monedero_WS_Estado varchar(255) NULL,
+    Monedero_WS_Respuesta_Fecha datetime NULL,
+    Monedero_WS_Respuesta varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TNauca_x_Pais.vb:34
+CREATE TABLE Nauca_x_Pais (
+    Emp_Id int NULL,
+    Nauca_Id varchar(255) NULL,
+    Pais_Id varchar(255) NULL,
+    Nauca_DAI float NULL,
+    Nauca_Selectivo float NULL,
+    Nauca_Ley6946 float NULL,
+    Nauca_IDA float NULL,
+    Nauca_IFAM float NULL,
+    Nauca_Especifico float NULL,
+    Nauca_Otro float NULL,
+    Nauca_Ganancia_Estimada float NULL,
+    Nauca_Sobretasa float NULL,
+    Nauca_Venta float NULL,
+    Nauca_Fec_Actualizacion datetime NULL,
+    Usuario_id int NULL,
+    Nauca_Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TNivel4.vb:29
+CREATE TABLE Nivel4 (
+    Emp_id int NULL,
+    Nivel1_id int NULL,
+    Nivel2_id int NULL,
+    Nivel3_id int NULL,
+    Nivel4_id int NULL,
+    Nivel4_Nombre varchar(255) NULL,
+    Nivel4_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TNoticias.vb:224
+CREATE TABLE Noticias_x_Sucursal (
+    Emp_id int NULL,
+    Suc_Id int NULL,
+    Noticias_id bigint NULL,
+    NxS_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TObservacionGrupoEncabezado.vb:32
+CREATE TABLE Observacion_Grupo_Encabezado (
+    Emp_Id int NULL,
+    Grupo_Observ_Id int NULL,
+    Grupo_Observ_Nombre varchar(255) NULL,
+    Grupo_Observ_Receta bit NULL,
+    Grupo_Observ_Imprimir_Venta bit NULL,
+    Grupo_Observ_Agregar_PV bit NULL,
+    Grupo_Observ_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TKiosco.vb:282
+CREATE TABLE Parametro_Kiosco (
+    Kiosco_Id int NULL,
+    Parametro_Nombre varchar(255) NULL,
+    Parametro_Valor varchar(255) NULL,
+    Parametro_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TMonederoPlanCriterio.vb:36
+CREATE TABLE Plan_Monedero_Criterio (
+    Emp_Id int NULL,
+    Monedero_Criterio_Id int NULL,
+    Monedero_Criterio_Nombre varchar(255) NULL,
+    Monedero_Criterio_Tipo int NULL,
+    Monedero_Criterio_Prioridad int NULL,
+    Monedero_Criterio_Valor float NULL,
+    Monedero_Criterio_Periodo int NULL,
+    Monedero_Criterio_Plan int NULL,
+    Monedero_Criterio_Activo bit NULL,
+    Monedero_Criterio_Fecha_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursal.3.vb:68
+CREATE TABLE Precio_Futuro_Det_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    PF_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/Tpreguntas.vb:274
+CREATE TABLE Preguntas_x_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Pregunta_Id int NULL,
+    PxS_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArchivo.vb:209
+CREATE TABLE pritarix_Archivo_Encabezado (
+    Emp_Id int NULL,
+    PedidoWeb_id bigint NULL,
+    Suc_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.vb:51
+CREATE TABLE Promocion_Patrocinador_Cupon (
+    Emp_Id int NULL,
+    Promocion_Nombre varchar(255) NULL,
+    Promocion_Monto_Cupon float NULL,
+    Promocion_Monto_Genera_Cupon float NULL,
+    Promocion_Politica_Cupon int NULL,
+    Promocion_Fecha_Inicio datetime NULL,
+    Promocion_Fecha_Final datetime NULL,
+    Promocion_Hora_Inicio datetime NULL,
+    Promocion_Hora_Final datetime NULL,
+    Promocion_Fecha_Limite datetime NULL,
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
+    Promocion_Aplica_Venta_Monedero bit NULL,
+    Promocion_Aplica_Tipo_Cliente bit NULL,
+    Promocion_Aplica_Marca_Comercial bit NULL,
+    Promocion_Acumula_Monedero_Redimir_Cupon bit NULL,
+    Promocion_Monedero_Multiplica_Cupon bit NULL,
+    Promocion_Factor_Multiplicador_Monedero float NULL,
+    Promocion_Activa bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Id int IDENTITY(1,1) NOT NULL,
+    Promocion_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.vb:927
+CREATE TABLE Promocion_Patrocinador_Cupon_Articulo (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Factor_Multiplicador float NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Articulo_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.2.vb:29
+CREATE TABLE Promocion_Patrocinador_Cupon_Articulo_Canje (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Monto_Maximo_Cupones float NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Articulo_Canje_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.vb:962
+CREATE TABLE Promocion_Patrocinador_Cupon_Formato (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Cupon_Encabezado varchar(255) NULL,
+    Cupon_Seccion1 varchar(255) NULL,
+    Cupon_Seccion2 varchar(255) NULL,
+    Cupon_PiePagina varchar(255) NULL,
+    Cupon_Imagen_Path varchar(255) NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Formato_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.vb:893
+CREATE TABLE Promocion_Patrocinador_Cupon_Marca_Comercial (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Marca_Comercial_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Marca_Comercial_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromoPatrocinadorSucursal.vb:44
+CREATE TABLE Promocion_Patrocinador_Cupon_Sucursal (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Suc_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Sucursal_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPromocionPatrocinadorCupon.vb:859
+CREATE TABLE Promocion_Patrocinador_Cupon_Tipo_Cliente (
+    Promocion_Patrocinador_Cupon_Id int NULL,
+    Tipo_Cliente_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Patrocinador_Cupon_Tipo_Cliente_Id int IDENTITY(1,1) NOT NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TProveedorAgenciaFtp.vb:47
+CREATE TABLE Proveedor_Agencia_Ftp (
+    Emp_Id int NULL,
+    Prov_Id int NULL,
+    Agencia_Id int NULL,
+    Ftp_id varchar(255) NULL,
+    Agencia_FTP_URL varchar(255) NULL,
+    Agencia_FTP_Fec_Actualizacion datetime NULL,
+    Agencia_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloXProveedor.3.vb:208
+CREATE TABLE Proveedor_Agencia_x_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Prov_Id int NULL,
+    Agencia_Id int NULL,
+    PXS_Dias_Compra varchar(255) NULL,
+    PXS_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursal.14.vb:270
+CREATE TABLE Proveedor_Cedi_x_Cadena (
+    Emp_Id int NULL,
+    Cedi_Id int NULL,
+    Cadena_Id int NULL,
+    Prov_Id int NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TProveedorClasificacion.vb:34
+CREATE TABLE Proveedor_Clasificacion (
+    Emp_Id int NULL,
+    Clasificacion_Id int NULL,
+    Clasificacion_Nombre varchar(255) NULL,
+    Clasificacion_Porc_Percepcion float NULL,
+    Clasificacion_Porc_Retencion float NULL,
+    Clasificacion_Monto_Percepcion float NULL,
+    Clasificacion_Monto_Retencion float NULL,
+    Clasificacion_Es_Percepcion bit NULL,
+    Clasificacion_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TProveedorDescuentoCalculo.vb:28
+CREATE TABLE Proveedor_Descuento_Calculo (
+    Calculo_Tipo varchar(255) NULL,
+    Calculo_Aplica_Impuesto bit NULL,
+    Calculo_Orden int NULL,
+    Calculo_Fec_Actualizacion datetime NULL,
+    Emp_Id int NULL,
+    Prov_Id int NULL,
+    DefDesc_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TProveedor_Formato_Archivo_Encabezado.vb:94
+CREATE TABLE Proveedor_Formato_Archivo_Detalle (
+    Emp_id int NULL,
+    Formato_Archivo_Id int NULL,
+    Formato_Archivo_EncaDeta varchar(255) NULL,
+    Formato_Archivo_Codigo varchar(255) NULL,
+    Formato_Archivo_Inicio varchar(255) NULL,
+    Formato_Archivo_Largo varchar(255) NULL,
+    Formato_Archivo_Tipo varchar(255) NULL,
+    Formato_Archivo_Formato varchar(255) NULL,
+    Formato_Archivo_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TProveedor_Formato_Archivo_Encabezado.vb:37
+CREATE TABLE Proveedor_Formato_Archivo_Encabezado (
+    Emp_Id int NULL,
+    Formato_Archivo_Id int NULL,
+    Formato_Archivo_Nombre varchar(255) NULL,
+    Formato_Archivo_Formato varchar(255) NULL,
+    Formato_Archivo_Tiene_Encabezado bit NULL,
+    Formato_Archivo_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/Cat_Proveedor.Ftp.vb:32
+CREATE TABLE Proveedor_Ftp (
+    Emp_Id int NULL,
+    Ftp_id int NULL,
+    FTP_Nombre varchar(255) NULL,
+    Ftp_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TAnalisisCajasOnLine.vb:26
+CREATE TABLE PV_Analisis_Cajas_OnLine (
+    Caja_id int NULL,
+    Emp_id int NULL,
+    Caja_Activa varchar(255) NULL,
+    Cierre_Estado varchar(255) NULL,
+    Suc_id int NULL,
+    Cierre_id int NULL,
+    Usuario_id int NULL,
+    Cierre_Fecha_Apertura datetime NULL,
+    Cierre_Fecha_Cierre datetime NULL,
+    Fecha_Ultima_Sincronizacion datetime NULL,
+    Bit_MacAddress varchar(255) NULL,
+    Bit_IpAddress varchar(255) NULL,
+    Bit_ComputerName varchar(255) NULL,
+    Bit_Fecha datetime NULL,
+    Bit_Cierre_id int NULL,
+    Bit_Usuario_id int NULL,
+    Estatus_Ultima_Sincronizacion varchar(255) NULL,
+    Analisis_Fecha_Ejecucion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TPVBitacoraControlExpress.vb:35
+CREATE TABLE PV_Bitacora_Control_Express (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Bitacora_Fecha datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TArticuloFavoritos.vb:55
+CREATE TABLE PV_Favoritos_Articulos (
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Articulo_Orden int NULL,
+    Articulo_Fec_Actualizacion datetime NULL,
+    Usuario_Id int NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TCategoriaFavoritos.vb:46
+CREATE TABLE PV_Favoritos_Categorias (
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    Categoria_Orden int NULL,
+    Categoria_Fec_Actualizacion datetime NULL,
+    Usuario_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFORMAT_DOC_ENCABEZADO.vb:204
+CREATE TABLE Pv_Format_Doc_Detalle (
+    Documento varchar(255) NULL,
+    Datos varchar(255) NULL,
+    X varchar(255) NULL,
+    Y varchar(255) NULL,
+    Font varchar(255) NULL,
+    Size varchar(255) NULL,
+    Align varchar(255) NULL,
+    Incremento int NULL,
+    Ignorar varchar(255) NULL,
+    Imprimir_Contenido varchar(255) NULL,
+    Contenido varchar(255) NULL,
+    Campo_BD varchar(255) NULL,
+    Formato varchar(255) NULL,
+    Detalle int NULL,
+    Longitud int NULL,
+    Observ_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFORMAT_DOC_ENCABEZADO.vb:35
+CREATE TABLE Pv_Format_Doc_Encabezado (
+    Documento varchar(255) NULL,
+    Width int NULL,
+    Height int NULL,
+    Incremento int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFormat_Ticket_Encabezado.vb:100
+CREATE TABLE PV_Format_Ticket_Detalle (
+    Formato_Id int NULL,
+    Formato_Parte varchar(255) NULL,
+    Formato_Linea int NULL,
+    Formato_Nombre varchar(255) NULL,
+    Formato_Codigo varchar(255) NULL,
+    Formato_Formato varchar(255) NULL,
+    Formato_Alineado varchar(255) NULL,
+    Formato_Largo int NULL,
+    Formato_Inicio int NULL,
+    Formato_Minimo int NULL,
+    Formato_Final int NULL,
+    Formato_Maximo int NULL,
+    Formato_Encabezado bit NULL,
+    Formato_Evaluar varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TFormat_Ticket_Encabezado.vb:39
+CREATE TABLE Pv_Format_Ticket_Encabezado (
+    Formato_Id int NULL,
+    Formato_Nombre varchar(255) NULL,
+    Formato_Mostrar_SubTotal bit NULL,
+    Formato_Mostrar_Impuesto bit NULL,
+    Formato_Mostrar_Descuento bit NULL,
+    Formato_Mostrar_Gasto bit NULL,
+    Formato_Mostrar_Redondeo bit NULL,
+    Formato_Mostrar_Servicios bit NULL,
+    Formato_Desc_Imp_Post_Total bit NULL,
+    Formato_Mostrar_Datos_Cliente bit NULL,
+    Formato_Mostrar_Peso_Articulo bit NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTransferenciaBancaria.vb:41
+CREATE TABLE PV_Transferencia_Bancaria_Control (
+    Emp_Id int NULL,
+    Transferencia_Estado varchar(255) NULL,
+    Usuario_Id_Aplica int NULL,
+    Transferencia_Fecha_Aplicacion datetime NULL,
+    Usuario_Id_Rechaza int NULL,
+    Transferencia_Fecha_Rechazo datetime NULL,
+    Usuario_Id_Factura int NULL,
+    Transferencia_Fecha_Facturacion datetime NULL,
+    Consecutivo int NULL,
+    Id int NULL,
+    Suc_Id int NULL,
+    Venta_Id int NULL,
+    CC_Id int NULL,
+    Orden_Id int NULL,
+    Socio_Nombre varchar(255) NULL,
+    Socio_Correo varchar(255) NULL,
+    Socio_Telefono varchar(255) NULL,
+    Banco_Id int NULL,
+    Cuenta_Id int NULL,
+    Cuenta_Numero varchar(255) NULL,
+    Transferencia_Numero varchar(255) NULL,
+    Moneda_Id int NULL,
+    Transferencia_Total float NULL,
+    Transferencia_Total_Moneda float NULL,
+    Transferencia_Total_Tipo_Cambio float NULL,
+    Transferencia_Comprobante varbinary(max) NULL,
+    Transferencia_Fecha datetime NULL,
+    TipoDoc_Id_Ref int NULL,
+    Suc_Id_Ref int NULL,
+    Caja_Id_Ref int NULL,
+    Factura_Id_Ref int NULL,
+    Cierre_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TRedondeoRangosVentas.vb:43
+CREATE TABLE Rangos_Venta_Bajo_Costo (
+    Emp_Id int NULL,
+    Rango_Desde float NULL,
+    Rango_Hasta float NULL,
+    Porcentaje_Utilidad float NULL,
+    Rango_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TRedondeoRangos.vb:38
+CREATE TABLE Redondeo_Rangos (
+    Emp_id int NULL,
+    Redondeo_Desde float NULL,
+    Redondeo_Hasta float NULL,
+    Redondeo_Nivel int NULL,
+    Redondeo_Fec_Actualizacion datetime NULL,
+    Redondeo_Limite int NULL,
+    Redondeo_Factor float NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TServicioExternoBitacoraActualizacion.vb:26
+CREATE TABLE Servicio_Externo_Bitacora_Actualizacion (
+    Emp_Id int NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Proceso_Id int NULL,
+    Proceso_Nombre varchar(255) NULL,
+    Proceso_Estado varchar(255) NULL,
+    Proceso_Mensaje varchar(255) NULL,
+    Proceso_Fec_Insercion datetime NULL,
+    Bitacora_Id bigint NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TServicioExternoComision.vb:41
+CREATE TABLE Servicio_Externo_Comision (
+    Emp_Id int NULL,
+    Servicio_Id int NULL,
+    Autorizador_Id int NULL,
+    Comision_Id int NULL,
+    Comision_Tipo int NULL,
+    Comision_Monto_Minimo float NULL,
+    Comision_Monto_Maximo float NULL,
+    Comision_Porcentaje float NULL,
+    Comision_Monto_Fijo float NULL,
+    Comision_Nombre varchar(255) NULL,
+    Comision_Porcentaje_Monto_Minimo float NULL,
+    Comision_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSubCategoriaProv.vb:39
+CREATE TABLE SubCategoria_Proveedor (
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    SubCategoria_id int NULL,
+    SubCategoria_Nombre varchar(255) NULL,
+    SubCategoria_Prov_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursal.14.vb:117
+CREATE TABLE Sucursal_Min_Max (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    PV_Min float NULL,
+    PV_Max float NULL,
+    Rotacion_Dias bit NULL,
+    Minimo float NULL,
+    Maximo float NULL,
+    SMM_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TSucursalResolucion.vb:45
+CREATE TABLE Sucursal_Resolucion (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    SubDoc_Tipo_Consecutivo varchar(255) NULL,
+    Detalle_Id int NULL,
+    Serie_Id varchar(255) NULL,
+    Resolucion_Id varchar(255) NULL,
+    Resolucion_Fecha datetime NULL,
+    Resolucion_Fec_Ingreso datetime NULL,
+    Resolucion_Doc_Inicio int NULL,
+    Resolucion_Doc_Final int NULL,
+    Resolucion_Estado varchar(255) NULL,
+    Resolucion_Fec_Vencimiento datetime NULL,
+    Resolucion_Tipo_Comprobante_FE varchar(255) NULL,
+    Usuario_id int NULL,
+    Resolucion_Doc_Sig_Numero int NULL,
+    Resolucion_Establecimiento int NULL,
+    Resolucion_Punto_Emision int NULL,
+    Fec_Ult_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerAsignacionTecnicoBitacora.vb:38
+CREATE TABLE Taller_Asignacion_Tecnico_Bitacora (
+    Emp_Id int NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Tecnico_Id bigint NULL,
+    Asignacion_Id int NULL,
+    Asignacion_Fecha datetime NULL,
+    TATB_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerComentario.vb:34
+CREATE TABLE Taller_Comentario (
+    Emp_Id int NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Comentario_Id int NULL,
+    Suc_Id int NULL,
+    Usuario_Id int NULL,
+    Tecnico_Id int NULL,
+    Reparacion_Estado int NULL,
+    Comentario_Fecha datetime NULL,
+    Comentario_Descripcion varchar(255) NULL,
+    Comentario_Importancia int NULL,
+    TC_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerDesperfecto.vb:42
+CREATE TABLE Taller_Desperfecto (
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    Subcategoria_Id int NULL,
+    Marca_Id int NULL,
+    Desperfecto_Id int NULL,
+    Desperfecto_Nombre varchar(255) NULL,
+    Desperfecto_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerDesperfectosXReparacion.vb:40
+CREATE TABLE Taller_Desperfecto_x_Reparacion (
+    Emp_Id int NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Categoria_Id int NULL,
+    Subcategoria_Id int NULL,
+    Marca_Id int NULL,
+    Desperfecto_Id int NULL,
+    TDxR_Fec_Actualizacion datetime NULL,
+    Casa_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerEstado.vb:72
+CREATE TABLE Taller_Reparacion_Estados (
+    Estado_Id int NULL,
+    Estado_Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerRepuesto.vb:38
+CREATE TABLE Taller_Reparacion_Repuesto (
+    Emp_Id int NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Repuesto_Id bigint NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Usuario_Id int NULL,
+    Tecnico_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Repuesto_Fecha datetime NULL,
+    Repuesto_Cantidad bigint NULL,
+    Repuesto_Estado varchar(255) NULL,
+    Repuesto_Fec_Actualizacion datetime NULL,
+    Repuesto_Fecha_Aplicado datetime NULL,
+    Repuesto_Costo float NULL,
+    Repuesto_Descuento float NULL,
+    Repuesto_Impuesto float NULL,
+    Repuesto_Servicio float NULL,
+    Repuesto_Precio float NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
+    Mov_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTallerTecnico.vb:33
+CREATE TABLE Taller_Tecnico (
+    Emp_Id int NULL,
+    Tecnico_Id bigint NULL,
+    Taller_Id int NULL,
+    Tecnico_Nombre varchar(255) NULL,
+    Tecnico_Estado int NULL,
+    Tecnico_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTareaDefinicion.vb:32
+CREATE TABLE Tarea_Definicion (
+    Emp_id int NULL,
+    Suc_id int NULL,
+    Tarea_Id int NULL,
+    Tarea_Nombre varchar(255) NULL,
+    Tarea_Descripcion varchar(255) NULL,
+    Tarea_Habilitar int NULL,
+    Tarea_Tipo_Frecuencia int NULL,
+    Tarea_Inicio_Incremento int NULL,
+    Tarea_Incremento_Frecuencia int NULL,
+    Tarea_Tipo_Periodicidad int NULL,
+    Tarea_Arranque_Ejecucion_Unica datetime NULL,
+    Tarea_Periodicidad_Recurrente int NULL,
+    Tarea_Periodicidad_Tiempo int NULL,
+    Tarea_Hora_Inicio_Recurrente datetime NULL,
+    Tarea_Hora_Final_Recurrente datetime NULL,
+    Tarea_Fec_Inicio datetime NULL,
+    Tarea_Fec_Final datetime NULL,
+    Tarea_Estatus varchar(255) NULL,
+    Tarea_Ultima_Corrida datetime NULL,
+    Tarea_Proxima_Corrida datetime NULL,
+    Tarea_Sin_Fin bit NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTarjetaRango.vb:39
+CREATE TABLE Tarjeta_Rango (
+    Emp_Id int NULL,
+    Tarjeta_Id int NULL,
+    Rango_Inicial varchar(255) NULL,
+    Rango_Final varchar(255) NULL,
+    Tarjeta_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TTipoForma_Pago.vb:31
+CREATE TABLE Tipo_Forma_Pago (
+    Consecutivo bigint NULL,
+    Tipo_Id int NULL,
+    Tipo_Nombre varchar(255) NULL,
+    Tipo_Fec_Actualizacion datetime NULL,
+    Codigo_Interfaz varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TBodega.vb:494
+CREATE TABLE Tipo_Mov_Sucursal_Bodega (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Tipo_Id int NULL,
+    Tipo_Movimiento_Fec_Actualizacion datetime NULL,
+    Usuario_Id int NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TVideo.vb:30
+CREATE TABLE Video (
+    Emp_Id int NULL,
+    Video_Id int NULL,
+    Video_Nombre varchar(255) NULL,
+    Video_Activo bit NULL,
+    Video_Mute bit NULL,
+    Video_Fec_Actualizacion datetime NULL,
+    Video_Archivo varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TVideoFS.vb:89
+CREATE TABLE Video_FS (
+    Id int NULL,
+    Consecutivo int NULL,
+    Emp_Id int NULL,
+    Video_Id int NULL,
+    Video varbinary(max) NULL,
+    Nombre varchar(255) NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TVideo.vb:271
+CREATE TABLE Video_Programa (
+    Emp_Id int NULL,
+    Video_Id int NULL,
+    Video_Fecha_Inicio datetime NULL,
+    Video_Fecha_Final datetime NULL,
+    Video_Hora_Inicio datetime NULL,
+    Video_Hora_Final datetime NULL,
+    Programa_Id int NULL,
+    Programa_Nombre varchar(255) NULL,
+    Video_Dia1 bit NULL,
+    Video_Dia2 bit NULL,
+    Video_Dia3 bit NULL,
+    Video_Dia4 bit NULL,
+    Video_Dia5 bit NULL,
+    Video_Dia6 bit NULL,
+    Video_Dia7 bit NULL,
+    Video_Fec_Actualizacion datetime NULL
+)
+GO
+-- 011_WELVAVEXCatalogos/src/TVideoXSucursal.vb:38
+CREATE TABLE Video_X_Sucursal (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Video_Id int NULL,
+    Video_Fecha_Inicio datetime NULL,
+    Video_Fecha_Final datetime NULL,
+    Video_Hora_Inicio datetime NULL,
+    Video_Hora_Final datetime NULL,
+    Video_Dia1 bit NULL,
+    Video_Dia2 bit NULL,
+    Video_Dia3 bit NULL,
+    Video_Dia4 bit NULL,
+    Video_Dia5 bit NULL,
+    Video_Dia6 bit NULL,
+    Video_Dia7 bit NULL,
+    Video_Fec_Actualizacion datetime NULL
+)
+GO
+-- Tables of 011 the notes did not list: commission settings (TComision), price change batches
+-- (TCambioPrecios), future prices, partners (TTransferenciaBancaria), employee fingerprints,
+-- repair log and the external service frames log.
+CREATE TABLE Comision_Definicion (
+    Emp_Id int NOT NULL PRIMARY KEY,
+    Comision_Contado float NULL,
+    Comision_Credito float NULL,
+    Comision_Credito_Tipo varchar(50) NULL,
+    Comision_Fec_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE Comision_Forma_Pago (
+    Emp_Id int NOT NULL,
+    FP_Id int NOT NULL,
+    FP_Porcentaje float NULL,
+    FP_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, FP_Id)
+)
+GO
+CREATE TABLE Cambio_Precios_Encabezado (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Precios_Id int NOT NULL,
+    Precios_Descripcion varchar(255) NULL,
+    Precios_Estado varchar(2) NULL,
+    Precios_Corporativo bit NULL,
+    Usuario_Crea int NULL,
+    Fecha_Crea datetime NULL,
+    Usuario_Aplica int NULL,
+    Fecha_Aplica datetime NULL,
+    Usuario_Anula int NULL,
+    Fecha_Anula datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Precios_Id)
+)
+GO
+CREATE TABLE Cambio_Precios_Detalle (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Precios_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Detalle_Precio1 float NULL,
+    Detalle_Precio2 float NULL,
+    Detalle_Precio3 float NULL,
+    Detalle_Precio4 float NULL,
+    Detalle_Precio5 float NULL,
+    Detalle_Precio6 float NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Precios_Id, Articulo_Id)
+)
+GO
+CREATE TABLE Precio_Futuro_Enc (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    PF_Id int NOT NULL,
+    PF_Descripcion varchar(255) NULL,
+    PF_Estado varchar(2) NULL,
+    PF_Fecha_Aplicacion datetime NULL,
+    Usuario_Id int NULL,
+    PF_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, PF_Id)
+)
+GO
+CREATE TABLE Precio_Futuro_Det (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    PF_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    PF_Precio float NULL,
+    PF_Precio1 float NULL,
+    PF_Precio2 float NULL,
+    PF_Precio3 float NULL,
+    PF_Precio4 float NULL,
+    PF_Precio5 float NULL,
+    PF_Precio6 float NULL
+)
+GO
+CREATE TABLE Socio (
+    Socio_Id int NOT NULL PRIMARY KEY,
+    Socio_Nombre varchar(255) NULL,
+    Socio_Identificacion varchar(50) NULL,
+    Socio_Tarjeta varchar(50) NULL,
+    Socio_Correo varchar(255) NULL,
+    Socio_Telefono varchar(50) NULL
+)
+GO
+CREATE TABLE Empleado_Huella (
+    Empleado_Id int NOT NULL
+)
+GO
+CREATE TABLE Taller_Reparacion_Bitacora (
+    Emp_Id int NOT NULL,
+    Taller_Id int NOT NULL,
+    Reparacion_Id bigint NOT NULL,
+    Bitacora_Id int NOT NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_Evento varchar(500) NULL,
+    Usuario_Id int NULL,
+    Usuario_Nombre varchar(255) NULL,
+    TRB_Fec_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE Autorizador_Servicio_Bitacora_Trama (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    TipoDoc_Id int NULL,
+    Documento_Id bigint NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Documento_Serv_Externo varchar(100) NULL,
+    Bitacora_Fecha datetime NULL,
+    Bitacora_Usuario int NULL,
+    Bitacora_Trama varchar(max) NULL,
+    Bitacora_Codigo_Respuesta varchar(50) NULL,
+    Bitacora_Estado varchar(50) NULL,
+    Bitacora_Referencia varchar(100) NULL
+)
 GO

@@ -19,6 +19,84 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Margen5 float NULL,
     AxS_Margen6 float NULL,
     AxS_Activo_Venta bit NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
+    PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id),
+    AXS_Limite_Desc float NULL,
+    AxS_ABC varchar(255) NULL,
+    AxS_ABC_Auto bit NULL,
+    AxS_Costo_Actual_Dolar float NULL,
+    AxS_Costo_Anterior float NULL,
+    AxS_Costo_Bruto float NULL,
+    AxS_Costo_Bruto_Dolar float NULL,
+    AxS_Costo_Neto float NULL,
+    AxS_Costo_Total float NULL,
+    AxS_Desc_Precios float NULL,
+    AxS_Descuento float NULL,
+    AxS_Fec_Actualizacion datetime NULL,
+    AxS_Fecha_Act_UC datetime NULL,
+    AxS_Impuesto float NULL,
+    AxS_Margen float NULL,
+    AxS_Porc_Descuento float NULL,
+    AxS_Porc_Impuesto float NULL,
+    AxS_Porc_Pronto_Pago float NULL,
+    AxS_Precio float NULL,
+    AxS_Precio_Fijo int NULL,
+    AxS_Pronto_Pago float NULL,
+    AxS_Tipo_Cambio float NULL,
+    AxS_Ultimo_Costo float NULL,
+    AxS_Ultimo_Costo_Dolar float NULL,
+    Documento_id int NULL,
+    Documento_tipo varchar(255) NULL,
+    Prov_id int NULL,
+    Axb_Activo bit NULL
+)
+GO
+
+-- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:759
+CREATE TABLE Descuento_Venta_Articulo_Excluido (
+    Emp_Id int NULL,
+    Descuento_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:767
+CREATE TABLE Descuento_Venta_Cliente (
+    Emp_Id int NULL,
+    Descuento_id int NULL,
+    Cliente_Id int NULL,
+    Descuento_Fec_Actualizacion datetime NULL
+)
+GO
+-- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:775
+CREATE TABLE Descuento_Venta_Tipo_Cliente (
+    Emp_Id int NULL,
+    Descuento_Id int NULL,
+    Tipo_Cliente_Id int NULL,
+    Descuento_Activo bit NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+-- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:394
+CREATE TABLE PV_Lista_Precios_Clientes (
+    Emp_Id int NULL,
+    ListaP_Id int NULL,
+    Cliente_Id int NULL,
+    Cliente_Estado varchar(255) NULL,
+    Cliente_Fec_Actualizacion datetime NULL
+)
+GO
+-- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:409
+CREATE TABLE PV_Lista_Precios_Detalle (
+    Detalle_Precio int NULL,
+    Emp_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    ListaP_Id int NULL,
+    Detalle_Codigo_EAN varchar(255) NULL,
+    Detalle_Desc_Alterna varchar(255) NULL,
+    Detalle_Estado varchar(255) NULL,
+    Detalle_Precio_Final int NULL,
+    Detalle_Fec_Actualizacion datetime NULL
 )
 GO

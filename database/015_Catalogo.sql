@@ -79,7 +79,8 @@ CREATE TABLE Impuesto (
     Impuesto_Porcentaje float NULL,
     Impuesto_Fec_Actualizacion datetime NULL,
     Impuesto_Aplica_Venta bit NULL,
-    Impuesto_Aplica_Compra bit NULL
+    Impuesto_Aplica_Compra bit NULL,
+    Suc_Id int NULL
 )
 GO
 -- ---- CatalogoMasTests: supplier contacts, payment authorizers per branch, till resolutions ----
@@ -103,7 +104,8 @@ CREATE TABLE Autorizador_Servicio_x_Sucursal (
     Autorizador_Id int NOT NULL,
     Suc_Id int NOT NULL,
     AxS_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Autorizador_Id, Suc_Id)
+    PRIMARY KEY (Emp_Id, Autorizador_Id, Suc_Id),
+    AxS_CodigoInterno varchar(255) NULL
 )
 GO
 CREATE TABLE Caja_Resolucion (
@@ -132,7 +134,12 @@ CREATE TABLE Empleado (
     Empleado_Id int NOT NULL PRIMARY KEY,
     Empleado_Identificador varchar(50) NULL,
     Empleado_Nombre varchar(150) NULL,
-    Empleado_Registro_Huella_Obligatorio bit NULL
+    Empleado_Registro_Huella_Obligatorio bit NULL,
+    Emp_Fecha_Actualizacion datetime NULL,
+    Empleado_Huella1 varchar(255) NULL,
+    Empleado_Huella2 varchar(255) NULL,
+    Empleado_Huella1_Varbinary varbinary(max) NULL,
+    Empleado_Huella2_Varbinary varbinary(max) NULL
 )
 GO
 CREATE TABLE Caja (
@@ -169,7 +176,11 @@ CREATE TABLE Caja (
     Caja_Fec_Ult_Cierre_Z_Mensual datetime NOT NULL DEFAULT '1900-01-01',
     Caja_Journal bit NULL,
     Caja_Transaccion_Ficohsa bit NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id)
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id),
+    Caja_Anulacion varchar(255) NULL,
+    Caja_CreditoFiscal varchar(255) NULL,
+    Caja_Nota varchar(255) NULL,
+    Caja_Ticket varchar(255) NULL
 )
 GO
 CREATE TABLE SubDocumento (
@@ -179,7 +190,16 @@ CREATE TABLE SubDocumento (
     Doc_Id int NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NULL,
     SubDoc_EsFacturaElectronica bit NULL,
-    PRIMARY KEY (Emp_Id, SubDoc_Id)
+    PRIMARY KEY (Emp_Id, SubDoc_Id),
+    Consecutivo int NULL,
+    SubDoc_Comportamiento varchar(255) NULL,
+    SubDoc_Control_Resolucion bit NULL,
+    SubDoc_DevuelveFP varchar(255) NULL,
+    SubDoc_EsAnulacion bit NULL,
+    SubDoc_Fec_Actualizacion datetime NULL,
+    SubDoc_Id_Referencia bigint NULL,
+    SubDoc_Solicita_Identificacion_Monto float NULL,
+    SubDoc_Solicita_Identificacion_PV varchar(255) NULL
 )
 GO
 CREATE TABLE Articulo_Sugerido (
@@ -215,7 +235,12 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Promedio_Estacion decimal(18,4) NULL,
     AxB_Activo bit NULL,
     AxB_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id),
+    AxB_Cant_Ult_Compra float NULL,
+    AxB_Fec_Ult_Compra varchar(255) NULL,
+    AxB_Fec_Ult_Entrada varchar(255) NULL,
+    AxB_Fec_Ult_Salida varchar(255) NULL,
+    AxB_Fec_Ult_Venta varchar(255) NULL
 )
 GO
 CREATE TABLE Incidencia_Empleado (
@@ -253,7 +278,12 @@ CREATE TABLE FE_Identificacion_Tributaria (
 GO
 CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
-    SubDoc_Tipo_Es_Sucursal_FE bit NULL
+    SubDoc_Tipo_Es_Sucursal_FE bit NULL,
+    SubDoc_Tipo_Consecutivo_Cliente_FE bit NULL,
+    SubDoc_Tipo_Destino varchar(255) NULL,
+    SubDoc_Codigo_Interfaz varchar(255) NULL,
+    SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL,
+    SubDoc_Tipo_Nombre varchar(255) NULL
 )
 GO
 CREATE TABLE Receptor (

@@ -298,7 +298,8 @@ CREATE TABLE Autorizador_Tarjeta (
     Autorizador_Monto_Minimo_Voucher decimal(18,2) NULL,
     Autorizador_Terminal_Operacion varchar(50) NULL,
     Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Autorizador_Id)
+    PRIMARY KEY (Emp_Id, Autorizador_Id),
+    Autorizador_Fec_Actualizacion datetime NULL
 )
 GO
 CREATE TABLE Articulo_x_Proveedor (
@@ -317,7 +318,9 @@ CREATE TABLE Articulo_x_Proveedor (
     Prov_Bonificacion_Monto float NULL,
     Prov_Precio_Maximo decimal(18,4) NULL,
     Prov_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id)
+    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id),
+    AXP_Costo float NULL,
+    AXP_Parte varchar(255) NULL
 )
 GO
 CREATE TABLE Inv_Pedido_Web_Estatus (
@@ -361,7 +364,8 @@ CREATE TABLE Articulo_Sustituto (
     Sustituto_Estado varchar(10) NULL,
     Usuario_Id int NULL,
     Sustituto_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Sustituto_Id)
+    PRIMARY KEY (Emp_Id, Sustituto_Id),
+    Articulo_Id varchar(255) NULL
 )
 GO
 CREATE TABLE Articulo_Sustituto_Detalle (
@@ -383,5 +387,53 @@ CREATE TABLE Cliente_Afiliado (
     Afiliado_Estado varchar(1) NULL,
     Afiliado_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, Cliente_Id, Afiliado_Id)
+)
+GO
+
+-- 015_WELVAVEXControlBussness/src/TLealtad.vb:422
+CREATE TABLE Exp_Factura_Express (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    TipoDoc_id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
+    CC_Id int NULL,
+    Orden_Id int NULL,
+    Cierre_Id int NULL
+)
+GO
+-- 015_WELVAVEXControlBussness/src/TLealtad.vb:419
+CREATE TABLE Exp_Orden_Pago_Par (
+    Pago_Orden_Id_Interfaz varchar(255) NULL,
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Suc_Id int NULL,
+    Orden_Id int NULL,
+    Tipo_Id int NULL,
+    Pago_Total float NULL,
+    Pago_Id int NULL,
+    Pago_Fecha datetime NULL,
+    Pago_Numero varchar(255) NULL,
+    Pago_Descripcion varchar(255) NULL,
+    Pago_Aprovacion varchar(255) NULL,
+    Moneda_Id int NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Tarjeta_Id int NULL,
+    Pago_Total_Moneda decimal(18,4) NULL,
+    Pago_Total_Tipo_Cambio decimal(18,4) NULL
+)
+GO
+-- 015_WELVAVEXControlBussness/src/TSincronizacion.vb:928
+CREATE TABLE Monedero_Bitacora_Acum (
+    Terminal_Id int NULL,
+    Bitacora_Fecha_Aplicacion datetime NULL,
+    Bitacora_Estado int NULL,
+    Bitacora_Num_Intentos varchar(255) NULL,
+    Bitacora_Id bigint NULL,
+    Emp_Id int NULL,
+    TipoDoc_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL
 )
 GO

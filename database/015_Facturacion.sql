@@ -103,7 +103,9 @@ CREATE TABLE Factura_Detalle_Pendiente_Entrega (
     Detalle_Cantidad float NULL,
     Detalle_Entregado float NULL,
     Detalle_Domicilio bit NULL,
-    PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
+    PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id),
+    Bodega_Id int NULL,
+    Centro_Id bigint NULL
 )
 GO
 -- Layaways (020 TApartado, TApartadoEncabezado): the layaway header as the invoice header is
@@ -172,7 +174,8 @@ CREATE TABLE Apartado_Encabezado (
     Identificacion_Nombre varchar(255) NULL,
     Identificacion_Direccion varchar(max) NULL,
     Factura_Estado int NULL,
-    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
+    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id),
+    Apartado_Id bigint NULL
 )
 GO
 CREATE TABLE Apartado (

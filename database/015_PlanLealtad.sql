@@ -73,7 +73,37 @@ CREATE TABLE Monedero_Tarjetas (
     MonederoTarj_Categoria int NULL,
     MonederoTarj_Descripcion varchar(255) NULL,
     MonederoTarj_Usuario_Id int NULL,
-    Monedero_Tarj_Fec_Actualizacion datetime NULL
+    Monedero_Tarj_Fec_Actualizacion datetime NULL,
+    MonederoTarj_Acumulado int NULL,
+    MonederoTarj_Caja_Act varchar(255) NULL,
+    MonederoTarj_Caja_Id int NULL,
+    MonederoTarj_Cancelado float NULL,
+    MonederoTarj_Cliente_Id int NULL,
+    MonederoTarj_Mon_Compra float NULL,
+    MonederoTarj_Suc_Act varchar(255) NULL,
+    MonederoTarj_Suc_Id int NULL,
+    MonederoTarj_Usuario_Act varchar(255) NULL,
+    Monedero_Celular varchar(255) NULL,
+    Monedero_Email varchar(255) NULL,
+    Monedero_Fecha_Nacimiento datetime NULL,
+    Monedero_Formato_Identificacion varchar(255) NULL,
+    Monedero_Genero varchar(255) NULL,
+    Monedero_Identificacion varchar(255) NULL,
+    Monedero_Nivel1 varchar(255) NULL,
+    Monedero_Nivel2 varchar(255) NULL,
+    Monedero_Nivel3 varchar(255) NULL,
+    Monedero_Nivel4 varchar(255) NULL,
+    Monedero_Numero_Formulario varchar(255) NULL,
+    Monedero_Primer_Apellido varchar(255) NULL,
+    Monedero_Primer_Nombre varchar(255) NULL,
+    Monedero_Segundo_Apellido varchar(255) NULL,
+    Monedero_Segundo_Nombre varchar(255) NULL,
+    Monedero_Tarj_Fec_Inactivacion datetime NULL,
+    Monedero_Telefono varchar(255) NULL,
+    Monedero_Acum_Sig_Compra float NULL,
+    Monedero_Desde datetime NULL,
+    Monedero_Estado varchar(255) NULL,
+    Monedero_Limite_Uso float NULL
 )
 GO
 CREATE TABLE Monedero_Tarjetas_Mov (
@@ -91,7 +121,9 @@ CREATE TABLE Monedero_Tarjetas_Mov (
     Mov_Cancela float NULL,
     Mov_Final float NULL,
     Mov_Origen varchar(2) NULL,
-    Usuario_Id int NULL
+    Usuario_Id int NULL,
+    Factura_Fecha datetime NULL,
+    TipoDoc_Id int NULL
 )
 GO
 CREATE TABLE Monedero_Plan_Articulo (
