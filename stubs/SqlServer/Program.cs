@@ -77,7 +77,7 @@ sealed class ColumnCatalog
     public bool TryGet(uint table, int column, out (string Name, string Type, bool Identity) info) => columns.TryGetValue((table, (short)column), out info);
 }
 
-sealed class Session(TcpClient client)
+sealed partial class Session(TcpClient client)
 {
     readonly TdsStream tds = client == null ? null : new(client.GetStream());
     readonly Translator.Context context = new();
@@ -254,7 +254,43 @@ sealed class Session(TcpClient client)
     // Runs the statements of a batch; doneToken is DONE for a batch and DONEINPROC inside an RPC. Stops at the first error.
     void Batch(string sql, TdsWriter w, byte doneToken)
     {
-        foreach (var statement in Translator.Split(sql))
+        // GO ends a batch: each part runs on its own, and the first error stops the rest
+        var parts = System.Text.RegularExpressions.Regex.Split(sql, @"^[ \t]*GO[ \t]*\r?$", System.Text.RegularExpressions.RegexOptions.Multiline | System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        if (parts.Length > 1)
+        {
+            foreach (var part in parts)
+            {
+                string before = lastError;
+                lastError = null;
+                Batch(part, w, doneToken);
+                if (lastError != null) return;
+                lastError = before;
+            }
+            return;
+        }
+        var statements = Translator.Split(sql);
+        if (statements.Count > 0 && !Routine.Defines(statements[0], out _) && statements.Any(Control))
+        {
+            // DECLARE, IF, WHILE or a BEGIN block: the batch runs as a procedure body does, with its own variables
+            var saved = new Dictionary<string, string>(context.Parameters, StringComparer.OrdinalIgnoreCase);
+            byte inner = innerDone;
+            innerDone = doneToken;
+            try { Run(BodyParser.Parse(Translator.Tokenize(sql)), new(StringComparer.OrdinalIgnoreCase), w); }
+            catch (ReturnSignal) { }
+            catch (Exception e)
+            {
+                Error(w, e);
+                Tds.WriteDone(w, doneToken, 0x02 | 0x01, 0);
+            }
+            finally
+            {
+                innerDone = inner;
+                context.Parameters.Clear();
+                foreach (var (k, v) in saved) context.Parameters[k] = v;
+            }
+            return;
+        }
+        foreach (var statement in statements)
         {
             try { Statement(statement, w, doneToken); }
             catch (Exception e)
@@ -264,6 +300,12 @@ sealed class Session(TcpClient client)
                 return;
             }
         }
+    }
+
+    static bool Control(List<Tok> t)
+    {
+        var words = t.Where(x => x.Kind != K.Space).Take(2).ToList();
+        return words[0].IsAny("declare", "if", "while") || words[0].Is("begin") && !(words.Count > 1 && words[1].IsAny("tran", "transaction", "distributed"));
     }
 
     void Error(TdsWriter w, Exception e)
@@ -304,6 +346,9 @@ sealed class Session(TcpClient client)
             return;
         }
         if (first == "insert" && second == "bulk") { InsertBulk(t); Tds.WriteDone(w, doneToken, more, 0); return; }
+        if (Routine.Defines(t, out _)) { CreateRoutine(t, w, doneToken); return; }
+        if (first == "drop" && second is "proc" or "procedure" or "function") { DropRoutine(t, w, doneToken); return; }
+        if (first == "insert" && t.Any(x => x.IsAny("exec", "execute"))) { InsertExec(t, w, doneToken); return; }
         if (first is "exec" or "execute") { Exec(t, w, doneToken); return; }
         if (formatOnly && first != "select") { Tds.WriteDone(w, doneToken, more, 0); return; }
         string sql = Translator.Translate(t, context);
@@ -475,6 +520,7 @@ sealed class Session(TcpClient client)
             TableCollations(table, w, doneToken);
             return;
         }
+        if (RunProcedure(name, arguments, w, doneToken)) return;
         using (var exists = new NpgsqlCommand("SELECT count(*) FROM pg_proc WHERE proname = lower(@name)", pg))
         {
             exists.Parameters.AddWithValue("name", name);

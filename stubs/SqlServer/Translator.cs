@@ -165,10 +165,11 @@ static class Translator
             var tok = tokens[i];
             if (tok.IsSym("(")) depth++;
             if (tok.IsSym(")")) depth--;
-            if (tok.IsSym(";")) { Flush(); depth = 0; continue; }
+            bool routine = current.Count > 0 && Routine.Defines(current, out _);
+            if (tok.IsSym(";") && !routine) { Flush(); depth = 0; continue; }
             if (tok.Is("go") && (i == 0 || tokens[i - 1].Text.Contains('\n')) && (i + 1 == tokens.Count || tokens[i + 1].Text.Contains('\n')))
             { Flush(); depth = 0; continue; }
-            if (tok.Kind == K.Word && depth == 0 && StartsStatement(current, tok, NextTok(tokens, i))) Flush();
+            if (tok.Kind == K.Word && depth == 0 && !routine && StartsStatement(current, tok, NextTok(tokens, i))) Flush();
             current.Add(tok);
         }
         Flush();

@@ -92,7 +92,7 @@ BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $$;
 -- sql_information_schema): the tables and views of the database, their columns with the names CREATE TABLE gave them
 CREATE SCHEMA sys;
 CREATE VIEW sys.objects AS SELECT c.oid::integer AS object_id, c.relname::citext AS name, (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::citext AS type
-  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v') AND c.relname <> 'sqlserver_columns';
+  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v') AND c.relname NOT IN ('sqlserver_columns', 'sqlserver_procedures');
 CREATE VIEW sys.columns AS SELECT o.object_id, coalesce(s.name, a.attname)::citext AS name, a.attnum::integer AS column_id
   FROM sys.objects o JOIN pg_attribute a ON a.attrelid = o.object_id::oid AND a.attnum > 0 AND NOT a.attisdropped
   LEFT JOIN sqlserver_columns s ON s.tbl = o.name::text AND s.col = a.attname;
@@ -108,3 +108,8 @@ CREATE TABLE msdb.syscategories (category_id integer, name citext);
 CREATE TABLE msdb.sysjobs (job_id uuid, name citext, category_id integer);
 CREATE TABLE msdb.sysjobhistory (instance_id integer, job_id uuid, step_id integer, step_name citext, run_status integer, run_date integer,
   run_time integer, run_duration integer, message citext, server citext);
+
+-- CREATE PROCEDURE and CREATE FUNCTION keep their T-SQL text here (Procedures.cs)
+CREATE TABLE sqlserver_procedures (name text PRIMARY KEY, kind text, definition text);
+-- STRING_SPLIT(text, separator): its column value
+CREATE FUNCTION string_split(text, text) RETURNS TABLE (value citext) LANGUAGE sql IMMUTABLE AS 'SELECT * FROM string_to_table($1, $2)';

@@ -238,5 +238,57 @@ namespace SqlServerStub.Tests
                 Assert.Equal(1, Select(connection, "Select 1").Rows[0][0]);
             }
         }
-    }
+    
+        // A procedure kept by CREATE PROCEDURE runs with its arguments bound positionally (as 010's TStoreProcedure sends
+        // them), by name, and as an RPC; its variables, IF/WHILE, result sets and row counts reach the caller.
+        [Fact]
+        public void StoredProceduresRunPositionalNamedAndRpc()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Proc");
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Proc_Agregar @Nombre varchar(50), @Veces int = 1, @Monto money = NULL AS\r\nBEGIN\r\n" +
+                    "  SET NOCOUNT ON\r\n  DECLARE @i int = 0\r\n  WHILE @i < @Veces\r\n  BEGIN\r\n" +
+                    "    INSERT INTO Stub_Proc (Nombre, Activo, Monto) VALUES (@Nombre + '-' + CONVERT(varchar(5), @i), 1, ISNULL(@Monto, 0))\r\n" +
+                    "    SET @i = @i + 1\r\n  END\r\n  IF @Veces > 1 SELECT COUNT(*) AS Total FROM Stub_Proc WHERE Nombre LIKE @Nombre + '-%'\r\n" +
+                    "  ELSE SELECT @Nombre AS Solo\r\nEND\r\nGO");
+                var positional = Select(connection, " Exec dbo.Stub_Proc_Agregar 'Ana',3,2.5");
+                Assert.Equal("Total", positional.Columns[0].ColumnName);
+                Assert.Equal(3, positional.Rows[0][0]);
+                Assert.Equal("Luis", Select(connection, "EXEC Stub_Proc_Agregar @Nombre = 'Luis'").Rows[0]["Solo"]);
+                using (var command = new SqlCommand("Stub_Proc_Agregar", connection) { CommandType = CommandType.StoredProcedure })
+                {
+                    command.Parameters.AddWithValue("@Nombre", "Eva");
+                    command.Parameters.AddWithValue("@Veces", 2);
+                    using (var reader = command.ExecuteReader()) { Assert.True(reader.Read()); Assert.Equal(2, reader.GetInt32(0)); }
+                }
+                Assert.Equal(2.5m, Select(connection, "Select Monto From Stub_Proc Where Nombre = 'Ana-2'").Rows[0][0]);
+                var missing = Assert.Throws<SqlException>(() => Run(connection, "Exec dbo.Stub_Proc_Agregar"));
+                Assert.Contains("@nombre", missing.Message, StringComparison.OrdinalIgnoreCase);
+            }
+        }
+
+        // SELECT @v = ..., OUTPUT parameters of a nested EXEC, INSERT ... EXEC, and the functions CREATE FUNCTION makes.
+        [Fact]
+        public void ProcedureVariablesOutputInsertExecAndFunctions()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Func");
+                Run(connection, "INSERT INTO Stub_Func (Nombre, Activo, Monto) VALUES ('a', 1, 10), ('b', 1, 20), ('c', 0, 30)");
+                Run(connection, "CREATE FUNCTION dbo.Stub_Lista(@Lista varchar(max)) RETURNS TABLE AS RETURN (SELECT CAST(value AS int) AS Id FROM STRING_SPLIT(@Lista, ','))\r\nGO");
+                Run(connection, "CREATE FUNCTION dbo.Stub_Total(@Activo bit) RETURNS money AS\r\nBEGIN\r\n  DECLARE @t money\r\n" +
+                    "  SELECT @t = SUM(Monto) FROM Stub_Func WHERE Activo = @Activo\r\n  IF @t IS NULL SET @t = 0\r\n  RETURN @t\r\nEND\r\nGO");
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Suma @Activo bit, @Total money OUTPUT AS\r\nBEGIN\r\n  SELECT @Total = dbo.Stub_Total(@Activo)\r\nEND\r\nGO");
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Filas @Lista varchar(100) AS\r\nSELECT F.Nombre FROM Stub_Func F INNER JOIN dbo.Stub_Lista(@Lista) L ON L.Id = F.Id ORDER BY F.Nombre\r\nGO");
+                Assert.Equal(30m, Select(connection, "DECLARE @x money\r\nEXEC dbo.Stub_Suma 1, @x OUTPUT\r\nSELECT @x AS Total").Rows[0]["Total"]);
+                Run(connection, "DROP TABLE IF EXISTS Stub_Copia");
+                Run(connection, "CREATE TABLE Stub_Copia (Nombre varchar(50))");
+                Run(connection, "INSERT INTO Stub_Copia (Nombre) EXEC dbo.Stub_Filas '1,3'");
+                var copied = Select(connection, "SELECT Nombre FROM Stub_Copia ORDER BY Nombre");
+                Assert.Equal(new object[] { "a", "c" }, new[] { copied.Rows[0][0], copied.Rows[1][0] });
+                Assert.Equal(0m, Select(connection, "SELECT dbo.Stub_Total(0) - 30 AS Resto").Rows[0][0]);
+            }
+        }
+}
 }
