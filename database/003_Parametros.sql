@@ -15,3 +15,17 @@ CREATE TABLE Proceso_Parametros (
     Parametro_Fec_Actualizacion datetime NULL
 )
 GO
+
+-- PROCESO_Definicion_Datos (TParametrosGeneral.Save, when the financial interface changes): the processes
+-- of the SAP and JDE interfaces stay active only while Parametro_Generales.Interfaz_Financiera names theirs.
+CREATE PROCEDURE dbo.PROCESO_Definicion_Datos AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Interfaz varchar(100) = ''
+    SELECT @Interfaz = ISNULL(Parametro_Valor, '') FROM Parametro_Generales WHERE Parametro_Nombre = 'Interfaz_Financiera'
+    UPDATE Proceso_Definicion SET Proceso_Activo = CASE WHEN @Interfaz LIKE 'SAP%' THEN 1 ELSE 0 END
+    WHERE Proceso_Tipo_Origen = 'InterfacesSAP' OR Proceso_Tipo_Destino = 'InterfacesSAP'
+    UPDATE Proceso_Definicion SET Proceso_Activo = CASE WHEN @Interfaz = 'JDE' THEN 1 ELSE 0 END
+    WHERE Proceso_Tipo_Origen = 'InterfacesJDE' OR Proceso_Tipo_Destino = 'InterfacesJDE'
+END
+GO

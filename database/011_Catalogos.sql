@@ -2553,3 +2553,212 @@ CREATE TABLE Autorizador_Servicio_Bitacora_Trama (
     Bitacora_Referencia varchar(100) NULL
 )
 GO
+
+-- Procedures of 011, worked out from their callers.
+-- Activa_Resolucion_Sucursal (TSucursalResolucion.Activa_Resolucion_Sucursal): the branch's active range
+-- of the document type ends (IN) and its first pending unexpired one (PE) becomes active (AC); the
+-- caller reloads the active range (the trailing values are passed but not read back).
+CREATE PROCEDURE dbo.Activa_Resolucion_Sucursal @Emp_Id int, @Suc_Id int, @SubDoc_Tipo_Consecutivo varchar(255),
+    @Resolucion_Doc_Sig_Numero bigint = NULL, @Serie_Id varchar(255) = NULL, @Resolucion_Id varchar(255) = NULL,
+    @Resolucion_Fecha datetime = NULL, @Resolucion_Fec_Vencimiento datetime = NULL, @Resolucion_Doc_Inicio bigint = NULL,
+    @Resolucion_Doc_Final bigint = NULL, @Resolucion_Tipo_Comprobante_FE varchar(255) = NULL,
+    @Resolucion_Establecimiento int = NULL, @Resolucion_Punto_Emision int = NULL AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Detalle_Id int
+    SELECT @Detalle_Id = MIN(Detalle_Id) FROM Sucursal_Resolucion
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo
+      AND Resolucion_Estado = 'PE' AND (Resolucion_Fec_Vencimiento IS NULL OR Resolucion_Fec_Vencimiento > GETDATE())
+    IF @Detalle_Id IS NULL RETURN
+    UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'IN', Fec_Ult_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo AND Resolucion_Estado = 'AC'
+    UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'AC', Fec_Ult_Actualizacion = GETDATE(),
+        Resolucion_Doc_Sig_Numero = ISNULL(Resolucion_Doc_Sig_Numero, Resolucion_Doc_Inicio)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo AND Detalle_Id = @Detalle_Id
+END
+GO
+-- AXB_Conjunto_Articulos (TArticuloXBodega.AXB_Conjunto_Articulos): the listed articles with their stock
+-- at the origin warehouse and at the destination warehouse.
+CREATE PROCEDURE dbo.AXB_Conjunto_Articulos @Emp_Id int, @Suc_Id varchar(50), @Bodega_Id varchar(50),
+    @Articulos varchar(max), @Suc_Destino varchar(50), @Bodega_Destino varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Articulo_Id, A.Articulo_Nombre, ISNULL(O.AxB_Existencia, 0) AS Existencia_Origen,
+        ISNULL(D.AxB_Existencia, 0) AS Existencia_Destino,
+        CASE WHEN D.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe_Destino
+    FROM Articulo A
+    LEFT JOIN Articulo_x_Bodega O ON O.Emp_Id = A.Emp_Id AND O.Articulo_Id = A.Articulo_Id
+        AND O.Suc_Id = CAST(@Suc_Id AS int) AND O.Bodega_Id = CAST(@Bodega_Id AS int)
+    LEFT JOIN Articulo_x_Bodega D ON D.Emp_Id = A.Emp_Id AND D.Articulo_Id = A.Articulo_Id
+        AND D.Suc_Id = CAST(@Suc_Destino AS int) AND D.Bodega_Id = CAST(@Bodega_Destino AS int)
+    WHERE A.Emp_Id = @Emp_Id AND A.Articulo_Id IN (SELECT LTRIM(RTRIM(value)) FROM STRING_SPLIT(@Articulos, ','))
+    ORDER BY A.Articulo_Id
+END
+GO
+-- Cambio_Precios_Equivalentes (TArticuloXSucursal.AXS_Conjunto_Articulos): for the listed articles, the
+-- articles equivalent to them (same Equivalente_Id) with their prices at the branch, so a price change
+-- can reach them too.
+CREATE PROCEDURE dbo.Cambio_Precios_Equivalentes @Emp_Id int, @Suc_Id varchar(50), @Articulos varchar(max) AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT DISTINCT E.Articulo_Id AS Articulo_Origen, Q.Articulo_Id, Q.Equivalente_Id, S.AxS_Precio1, S.AxS_Precio2,
+        S.AxS_Precio3, S.AxS_Precio4, S.AxS_Precio5, S.AxS_Precio6
+    FROM Articulo_Equivalente E
+    INNER JOIN Articulo_Equivalente Q ON Q.Emp_Id = E.Emp_Id AND Q.Equivalente_Id = E.Equivalente_Id AND Q.Articulo_Id <> E.Articulo_Id
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = Q.Emp_Id AND S.Articulo_Id = Q.Articulo_Id AND S.Suc_Id = CAST(@Suc_Id AS int)
+    WHERE E.Emp_Id = @Emp_Id AND E.Articulo_Id IN (SELECT LTRIM(RTRIM(value)) FROM STRING_SPLIT(@Articulos, ','))
+END
+GO
+-- Inv_Ajuste_Costo_Verifica_Articulos (TArticuloXSucursal.AXS_Verifica_Articulos_Ajuste_Costos): the listed
+-- articles with their costs at the branch; Existe = 0 for an article the branch does not carry.
+CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Verifica_Articulos @Emp_Id int, @Suc_Id int, @Articulos varchar(max) AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT L.Articulo_Id, A.Articulo_Nombre, ISNULL(S.AxS_Costo_Actual, 0) AS AxS_Costo_Actual,
+        ISNULL(S.AxS_Costo_Actual_Dolar, 0) AS AxS_Costo_Actual_Dolar, ISNULL(S.AxS_Ultimo_Costo, 0) AS AxS_Ultimo_Costo,
+        CASE WHEN S.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe
+    FROM (SELECT DISTINCT LTRIM(RTRIM(value)) AS Articulo_Id FROM STRING_SPLIT(@Articulos, ',')) L
+    LEFT JOIN Articulo A ON A.Emp_Id = @Emp_Id AND A.Articulo_Id = L.Articulo_Id
+    LEFT JOIN Articulo_x_Sucursal S ON S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = L.Articulo_Id
+    WHERE L.Articulo_Id <> ''
+END
+GO
+-- CU_Asociar_Articulo (TArticulo, child article): the child article is carried at every branch and
+-- warehouse its parent is, with the parent's prices when it has none.
+CREATE PROCEDURE dbo.CU_Asociar_Articulo @Emp_Id int, @Codigo_Padre varchar(50), @Articulo_Id varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4,
+        AxS_Precio5, AxS_Precio6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SELECT P.Emp_Id, P.Suc_Id, @Articulo_Id, P.AxS_Precio1, P.AxS_Precio2, P.AxS_Precio3, P.AxS_Precio4, P.AxS_Precio5,
+        P.AxS_Precio6, P.AxS_Costo_Actual, P.AxS_Activo_Venta, GETDATE()
+    FROM Articulo_x_Sucursal P
+    WHERE P.Emp_Id = @Emp_Id AND P.Articulo_Id = @Codigo_Padre
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal H WHERE H.Emp_Id = P.Emp_Id AND H.Suc_Id = P.Suc_Id AND H.Articulo_Id = @Articulo_Id)
+    INSERT INTO Articulo_x_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo, AxB_Fec_Actualizacion)
+    SELECT P.Emp_Id, P.Suc_Id, P.Bodega_Id, @Articulo_Id, 0, 0, P.AxB_Activo, GETDATE()
+    FROM Articulo_x_Bodega P
+    WHERE P.Emp_Id = @Emp_Id AND P.Articulo_Id = @Codigo_Padre
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Bodega H WHERE H.Emp_Id = P.Emp_Id AND H.Suc_Id = P.Suc_Id
+          AND H.Bodega_Id = P.Bodega_Id AND H.Articulo_Id = @Articulo_Id)
+END
+GO
+-- CU_Asociar_Articulos_Variables (TArticulo.CrearRelaciones_ArticuloVariable): the variant article takes
+-- the base article's characteristics and/or frequent questions it lacks.
+CREATE PROCEDURE dbo.CU_Asociar_Articulos_Variables @Emp_Id int, @Articulo_Base varchar(50), @Articulo_Variable varchar(50),
+    @Caracteristicas bit, @Frecuentes bit AS
+BEGIN
+    SET NOCOUNT ON
+    IF @Caracteristicas = 1
+        INSERT INTO Caracteristica_x_Articulo (Emp_Id, Articulo_Id, CaracterSubGrupoDet_Id, Usuario_Id, Fecha_Ultima_Actualizacion)
+        SELECT B.Emp_Id, @Articulo_Variable, B.CaracterSubGrupoDet_Id, B.Usuario_Id, GETDATE() FROM Caracteristica_x_Articulo B
+        WHERE B.Emp_Id = @Emp_Id AND B.Articulo_Id = @Articulo_Base
+          AND NOT EXISTS (SELECT 1 FROM Caracteristica_x_Articulo V WHERE V.Emp_Id = B.Emp_Id AND V.Articulo_Id = @Articulo_Variable
+              AND V.CaracterSubGrupoDet_Id = B.CaracterSubGrupoDet_Id)
+    IF @Frecuentes = 1
+        INSERT INTO Articulo_PregFrecuentes (Emp_Id, PregFrec_id, Articulo_Id, PregFrec_Descripcion, PregFrec_Orden, PregFrec_Fec_Actualizacion)
+        SELECT B.Emp_Id, B.PregFrec_id, @Articulo_Variable, B.PregFrec_Descripcion, B.PregFrec_Orden, GETDATE() FROM Articulo_PregFrecuentes B
+        WHERE B.Emp_Id = @Emp_Id AND B.Articulo_Id = @Articulo_Base
+          AND NOT EXISTS (SELECT 1 FROM Articulo_PregFrecuentes V WHERE V.Emp_Id = B.Emp_Id AND V.Articulo_Id = @Articulo_Variable
+              AND V.PregFrec_id = B.PregFrec_id)
+END
+GO
+-- CU_Actualizar_Catalogo_Agencia_Proveedor (TProveedorAgencia): the destination agency of the supplier
+-- gets the articles of the origin agency it does not list yet, with their costs and conditions.
+CREATE PROCEDURE dbo.CU_Actualizar_Catalogo_Agencia_Proveedor @Emp_Id int, @Prov_Id int, @Agencia_Origen_Id int,
+    @Agencia_Destino_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo, AxPA_Bonificacion_Monto,
+        AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Desc_Comercial, AxPA_Desc_Financiero, AxPA_Disponible,
+        AxPA_Factor_Empaque, AxPA_Fec_Actualizacion, AxPA_Parte, AxPA_Precio_Maximo)
+    SELECT O.Emp_Id, O.Articulo_Id, O.Prov_Id, @Agencia_Destino_Id, O.AxPA_Costo, O.AxPA_Bonificacion_Monto,
+        O.AxPA_Impuesto_Especifico, O.AxPA_Monto_Estiba, O.AxPA_Desc_Comercial, O.AxPA_Desc_Financiero, O.AxPA_Disponible,
+        O.AxPA_Factor_Empaque, GETDATE(), O.AxPA_Parte, O.AxPA_Precio_Maximo
+    FROM Articulo_x_Proveedor_Agencia O
+    WHERE O.Emp_Id = @Emp_Id AND O.Prov_Id = @Prov_Id AND O.Agencia_Id = @Agencia_Origen_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Proveedor_Agencia D WHERE D.Emp_Id = O.Emp_Id AND D.Prov_Id = O.Prov_Id
+          AND D.Agencia_Id = @Agencia_Destino_Id AND D.Articulo_Id = O.Articulo_Id)
+END
+GO
+-- Cambio_Precios_Carga_Masiva (TCargaXTabla, bulk price load): the prices of the load's detail rows go to
+-- the articles at their branches (a price of 0 leaves that price as it was).
+CREATE PROCEDURE dbo.Cambio_Precios_Carga_Masiva @Emp_Id int, @Precios_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Precio1 = CASE WHEN ISNULL(D.Detalle_Precio1, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio1 ELSE D.Detalle_Precio1 END,
+        AxS_Precio2 = CASE WHEN ISNULL(D.Detalle_Precio2, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio2 ELSE D.Detalle_Precio2 END,
+        AxS_Precio3 = CASE WHEN ISNULL(D.Detalle_Precio3, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio3 ELSE D.Detalle_Precio3 END,
+        AxS_Precio4 = CASE WHEN ISNULL(D.Detalle_Precio4, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio4 ELSE D.Detalle_Precio4 END,
+        AxS_Precio5 = CASE WHEN ISNULL(D.Detalle_Precio5, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio5 ELSE D.Detalle_Precio5 END,
+        AxS_Precio6 = CASE WHEN ISNULL(D.Detalle_Precio6, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio6 ELSE D.Detalle_Precio6 END,
+        AxS_Fec_Actualizacion = GETDATE()
+    FROM Carga_Masiva_Precio_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Precios_Id = @Precios_Id AND Articulo_x_Sucursal.Emp_Id = D.Emp_Id
+      AND Articulo_x_Sucursal.Suc_Id = D.Suc_Id AND Articulo_x_Sucursal.Articulo_Id = D.Articulo_Id
+END
+GO
+-- PV_Prefactura_Determina_Lista_Pendiente[_Detalle] (TArchivo): the company's web orders not processed
+-- yet, and their lines.
+CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente @Emp_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Emp_Id, A.PedidoWeb_id, A.Suc_Id, A.Bodega_id, A.Cliente_Id, A.Usuario_Id, A.PedidoWeb_Fec_Transaccion
+    FROM Inv_Pedido_Web_Encabezado A
+    WHERE A.Emp_Id = @Emp_Id AND ISNULL(A.PedidoWeb_Procesado, 0) = 0
+    ORDER BY A.Suc_Id, A.PedidoWeb_id
+END
+GO
+CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente_Detalle @Emp_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT D.Emp_Id, D.PedidoWeb_id, D.Suc_Id, D.Detalle_id, D.Articulo_Id, D.Detalle_Cantidad
+    FROM Inv_Pedido_Web_Detalle D
+    INNER JOIN Inv_Pedido_Web_Encabezado A ON A.Emp_Id = D.Emp_Id AND A.Suc_Id = D.Suc_Id AND A.PedidoWeb_id = D.PedidoWeb_id
+    WHERE D.Emp_Id = @Emp_Id AND ISNULL(A.PedidoWeb_Procesado, 0) = 0
+    ORDER BY D.Suc_Id, D.PedidoWeb_id, D.Detalle_id
+END
+GO
+-- CU_Copiar_Datos_Sucursal_Bodega (TSucursal.Copiar_Informacion): the destination branch takes the articles
+-- of the origin branch it does not carry (with their prices and costs) and the destination warehouse the
+-- articles of the origin warehouse (no stock); copy type 0 = existing warehouse, 1 = a new one.
+CREATE PROCEDURE dbo.CU_Copiar_Datos_Sucursal_Bodega @Emp_Id int, @Suc_Id int, @Bodega_Origen_Id int, @Tipo_Copia int,
+    @Suc_Destino_Id int, @Bodega_Destino_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5,
+        AxS_Precio6, AxS_Margen1, AxS_Margen2, AxS_Margen3, AxS_Margen4, AxS_Margen5, AxS_Margen6, AxS_Costo_Actual,
+        AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SELECT O.Emp_Id, @Suc_Destino_Id, O.Articulo_Id, O.AxS_Precio1, O.AxS_Precio2, O.AxS_Precio3, O.AxS_Precio4, O.AxS_Precio5,
+        O.AxS_Precio6, O.AxS_Margen1, O.AxS_Margen2, O.AxS_Margen3, O.AxS_Margen4, O.AxS_Margen5, O.AxS_Margen6, O.AxS_Costo_Actual,
+        O.AxS_Activo_Venta, GETDATE()
+    FROM Articulo_x_Sucursal O
+    WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND @Suc_Destino_Id <> @Suc_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal D WHERE D.Emp_Id = O.Emp_Id AND D.Suc_Id = @Suc_Destino_Id AND D.Articulo_Id = O.Articulo_Id)
+    INSERT INTO Articulo_x_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo, AxB_Fec_Actualizacion)
+    SELECT O.Emp_Id, @Suc_Destino_Id, @Bodega_Destino_Id, O.Articulo_Id, 0, 0, O.AxB_Activo, GETDATE()
+    FROM Articulo_x_Bodega O
+    WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Bodega_Id = @Bodega_Origen_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Bodega D WHERE D.Emp_Id = O.Emp_Id AND D.Suc_Id = @Suc_Destino_Id
+          AND D.Bodega_Id = @Bodega_Destino_Id AND D.Articulo_Id = O.Articulo_Id)
+END
+GO
+-- INV_Prefactura_BuscarArt (TArticulo.BuscarXNombre): the articles whose name holds the text, with the
+-- price of the customer's tier at the branch (tier 1 without a customer) and the warehouse stock.
+CREATE PROCEDURE dbo.INV_Prefactura_BuscarArt @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Nombre varchar(255), @Cliente_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Precio int = 1
+    SELECT @Precio = ISNULL(Cliente_Precio, 1) FROM Cliente WHERE Emp_Id = @Emp_Id AND Cliente_Id = @Cliente_Id
+    SELECT A.Articulo_Id, A.Articulo_Nombre,
+        CASE @Precio WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
+            WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END AS Precio,
+        ISNULL(B.AxB_Existencia, 0) AS Existencia
+    FROM Articulo A
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = A.Articulo_Id
+    LEFT JOIN Articulo_x_Bodega B ON B.Emp_Id = A.Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = A.Articulo_Id
+    WHERE A.Emp_Id = @Emp_Id AND A.Articulo_Nombre LIKE '%' + @Nombre + '%'
+    ORDER BY A.Articulo_Nombre
+END
+GO

@@ -100,3 +100,44 @@ CREATE TABLE PV_Lista_Precios_Detalle (
     Detalle_Fec_Actualizacion datetime NULL
 )
 GO
+
+-- FuzzyMatchString: how alike two texts are, as the number of characters of @Texto1 that @Texto2 holds
+-- in the same order (longest common subsequence, upper case); 013 TSolicitudArticulo keeps the articles
+-- whose name scores at least 70% of the searched text and lists the highest score first.
+CREATE FUNCTION dbo.FuzzyMatchString(@Texto1 varchar(300), @Texto2 varchar(300)) RETURNS int AS
+BEGIN
+    DECLARE @A varchar(300) = UPPER(ISNULL(@Texto1, ''))
+    DECLARE @B varchar(300) = UPPER(ISNULL(@Texto2, ''))
+    DECLARE @N int = LEN(@A)
+    DECLARE @M int = LEN(@B)
+    DECLARE @Anterior varchar(1000) = REPLICATE('000', @M + 1)
+    DECLARE @Actual varchar(1000)
+    DECLARE @I int = 1
+    DECLARE @J int
+    DECLARE @V int
+    DECLARE @Arriba int
+    DECLARE @Izquierda int
+    IF @N = 0 OR @M = 0 RETURN 0
+    WHILE @I <= @N
+    BEGIN
+        SET @Actual = '000'
+        SET @J = 1
+        WHILE @J <= @M
+        BEGIN
+            IF SUBSTRING(@A, @I, 1) = SUBSTRING(@B, @J, 1)
+                SET @V = CAST(SUBSTRING(@Anterior, (@J - 1) * 3 + 1, 3) AS int) + 1
+            ELSE
+            BEGIN
+                SET @Arriba = CAST(SUBSTRING(@Anterior, @J * 3 + 1, 3) AS int)
+                SET @Izquierda = CAST(SUBSTRING(@Actual, (@J - 1) * 3 + 1, 3) AS int)
+                SET @V = CASE WHEN @Arriba > @Izquierda THEN @Arriba ELSE @Izquierda END
+            END
+            SET @Actual = @Actual + RIGHT('000' + CAST(@V AS varchar(3)), 3)
+            SET @J = @J + 1
+        END
+        SET @Anterior = @Actual
+        SET @I = @I + 1
+    END
+    RETURN CAST(RIGHT(@Anterior, 3) AS int)
+END
+GO
