@@ -1,6 +1,8 @@
 -- What the SQL Server stand-in (Program.cs) installs once in each PostgreSQL database it serves: SQL Server's functions
 -- and operators that the program's SQL uses and PostgreSQL lacks, and the table of the columns' SQL Server names and types.
 CREATE EXTENSION IF NOT EXISTS citext;
+-- SOUNDEX (013 TSolicitudArticulo selects it beside its fuzzy score)
+CREATE EXTENSION IF NOT EXISTS fuzzystrmatch;
 CREATE TABLE sqlserver_columns (tbl text, col text, name text, type text, PRIMARY KEY (tbl, col));
 
 -- bit columns are boolean: they take 1/0 and compare with 1/0

@@ -63,4 +63,21 @@ Public Class SolicitudArticuloTests
         Assert.True(vNinguno.Eof)
         Assert.Equal("No se encontraron artículos relacionados", vNinguno.MSG_Error)
     End Sub
+
+    <Fact>
+    Public Sub Busqueda_por_nombre_puntua_el_nombre_mas_parecido_primero()
+        Using vConexion As New SqlConnection(_Cadena)
+            vConexion.Open()
+            For Each vNombre In {("CB-1", "Silla roja"), ("CB-2", "Silla rosada")}
+                Ejecutar(vConexion, "UPDATE Articulo SET Articulo_Nombre = @Nombre WHERE Emp_Id = @Emp AND Articulo_Id = @Id",
+                         New SqlParameter("@Nombre", vNombre.Item2), New SqlParameter("@Id", vNombre.Item1))
+            Next
+        End Using
+        Dim vSolicitud As New TSolicitudArticulo(New Acceso_MSSQLServer(_Cadena, TipoBaseDatos.MSSQL))
+        Assert.True(vSolicitud.List(New ParamFilter With {.Empresa = _Empresa, .Sucursal = 1, .Articulo = "", .Nombre = "silla roja"}), vSolicitud.MSG_Error)
+        ' FuzzyMatchString counts the searched letters the name holds in order; names under 70% are left out.
+        Dim vPuntos = vSolicitud.Data.Tables("Articulos").Rows.Cast(Of DataRow)().OrderByDescending(Function(f) CInt(f("Score"))).
+            Select(Function(f) (CStr(f("Articulo_Id")), CInt(f("Score")))).ToArray()
+        Assert.Equal({("CB-1", 10), ("CB-2", 9)}, vPuntos)
+    End Sub
 End Class
