@@ -20,7 +20,7 @@ GO
 -- of the SAP and JDE interfaces stay active only while Parametro_Generales.Interfaz_Financiera names theirs.
 CREATE PROCEDURE dbo.PROCESO_Definicion_Datos AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Interfaz varchar(100) = ''
     SELECT @Interfaz = ISNULL(Parametro_Valor, '') FROM Parametro_Generales WHERE Parametro_Nombre = 'Interfaz_Financiera'
     UPDATE Proceso_Definicion SET Proceso_Activo = CASE WHEN @Interfaz LIKE 'SAP%' THEN 1 ELSE 0 END

@@ -60,7 +60,7 @@ GO
 -- chain), each one getting what it lacks (TSegMenu/TSegMenuOpciones after saving a role's grants).
 CREATE PROCEDURE dbo.Seg_Heredar_Permisos_Rol @Rol_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Hijo int = 0
     DECLARE @Padre int
     DECLARE @Pasos int
@@ -94,7 +94,7 @@ GO
 CREATE PROCEDURE dbo.P_Actualiza_Seg_Menu_Opciones_x_Usuario @Usuario_Id int, @Rol_Id int, @Modulo_Id int = 0,
     @Menu_Id int = 0, @Opcion_Id int = 0, @Accion varchar(50) = 'INSERTAR' AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF UPPER(@Accion) = 'INSERTAR'
     BEGIN
         IF NOT EXISTS (SELECT 1 FROM Seg_Usuario_x_Rol WHERE Usuario_Id = @Usuario_Id AND Rol_Id = @Rol_Id)
@@ -136,7 +136,7 @@ GO
 CREATE PROCEDURE dbo.P_Hereda_Seg_Menu_Opciones @Usuario_Id int, @Rol_Id int, @Modulo_Id int,
     @Menu_Id int = 0, @Opcion_Id int = 0, @Accion varchar(50) = 'HEREDAR' AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF UPPER(@Accion) = 'HEREDAR'
     BEGIN
         DELETE FROM Seg_Menu_Opciones_x_Usuario WHERE Modulo_Id = @Modulo_Id
@@ -158,7 +158,7 @@ GO
 -- whose parent is not @Rol_Padre and whose level is at least @Nivel_Padre, through every role a user has.
 CREATE PROCEDURE dbo.Lista_Usuario_x_Rol_Multiple @Rol_Padre int, @Nivel_Padre int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Rol_Id, A.Rol_Nombre, B.Usuario_Id, B.Usuario_Nombre, B.Usuario_Email, B.Usuario_Login,
         B.Usuario_Corporativo, ISNULL(C.Horario_Id, 0) AS Horario_Id, B.Usuario_Expira, B.Usuario_Cuenta_Bloqueada,
         B.Usuario_Forzar_Politica_Pw, B.Usuario_Puede_Cambiar_Pw, B.Usuario_Cambiar_Pw_Siguiente_Ingreso,
@@ -177,7 +177,7 @@ GO
 CREATE PROCEDURE dbo.Seg_Actualiza_Localizaciones_Rol_Usuario @Tipo_Registro int, @Tipo_Pantalla int,
     @Rol_Id int, @Usuario_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF @Tipo_Pantalla = 1
     BEGIN
         INSERT INTO Seg_Empresa_x_Usuario (Emp_Id, Usuario_Id, ExU_Fec_Actualizacion)

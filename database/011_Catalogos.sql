@@ -2564,7 +2564,7 @@ CREATE PROCEDURE dbo.Activa_Resolucion_Sucursal @Emp_Id int, @Suc_Id int, @SubDo
     @Resolucion_Doc_Final bigint = NULL, @Resolucion_Tipo_Comprobante_FE varchar(255) = NULL,
     @Resolucion_Establecimiento int = NULL, @Resolucion_Punto_Emision int = NULL AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Detalle_Id int
     SELECT @Detalle_Id = MIN(Detalle_Id) FROM Sucursal_Resolucion
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo
@@ -2582,7 +2582,7 @@ GO
 CREATE PROCEDURE dbo.AXB_Conjunto_Articulos @Emp_Id int, @Suc_Id varchar(50), @Bodega_Id varchar(50),
     @Articulos varchar(max), @Suc_Destino varchar(50), @Bodega_Destino varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, ISNULL(O.AxB_Existencia, 0) AS Existencia_Origen,
         ISNULL(D.AxB_Existencia, 0) AS Existencia_Destino,
         CASE WHEN D.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe_Destino
@@ -2595,25 +2595,25 @@ BEGIN
     ORDER BY A.Articulo_Id
 END
 GO
--- Cambio_Precios_Equivalentes (TArticuloXSucursal.AXS_Conjunto_Articulos): for the listed articles, the
--- articles equivalent to them (same Equivalente_Id) with their prices at the branch, so a price change
--- can reach them too.
+-- Cambio_Precios_Equivalentes (TArticuloXSucursal.AXS_Conjunto_Articulos): the listed codes, an equivalent
+-- code read as its article (Articulo_Equivalente), with the article's name, cost and prices at the branch.
 CREATE PROCEDURE dbo.Cambio_Precios_Equivalentes @Emp_Id int, @Suc_Id varchar(50), @Articulos varchar(max) AS
 BEGIN
-    SET NOCOUNT ON
-    SELECT DISTINCT E.Articulo_Id AS Articulo_Origen, Q.Articulo_Id, Q.Equivalente_Id, S.AxS_Precio1, S.AxS_Precio2,
-        S.AxS_Precio3, S.AxS_Precio4, S.AxS_Precio5, S.AxS_Precio6
-    FROM Articulo_Equivalente E
-    INNER JOIN Articulo_Equivalente Q ON Q.Emp_Id = E.Emp_Id AND Q.Equivalente_Id = E.Equivalente_Id AND Q.Articulo_Id <> E.Articulo_Id
-    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = Q.Emp_Id AND S.Articulo_Id = Q.Articulo_Id AND S.Suc_Id = CAST(@Suc_Id AS int)
-    WHERE E.Emp_Id = @Emp_Id AND E.Articulo_Id IN (SELECT LTRIM(RTRIM(value)) FROM STRING_SPLIT(@Articulos, ','))
+    SET NOCOUNT ON;
+    SELECT L.Codigo, S.Articulo_Id, A.Articulo_Nombre, S.AxS_Costo_Actual, S.AxS_Precio1, S.AxS_Precio2, S.AxS_Precio3,
+        S.AxS_Precio4, S.AxS_Precio5, S.AxS_Precio6
+    FROM (SELECT DISTINCT LTRIM(RTRIM(value)) AS Codigo FROM STRING_SPLIT(@Articulos, ',')) L
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = @Emp_Id AND S.Suc_Id = CAST(@Suc_Id AS int)
+        AND S.Articulo_Id = ISNULL((SELECT MAX(E.Articulo_Id) FROM Articulo_Equivalente E
+            WHERE E.Emp_Id = @Emp_Id AND E.Equivalente_Id = L.Codigo), L.Codigo)
+    LEFT JOIN Articulo A ON A.Emp_Id = S.Emp_Id AND A.Articulo_Id = S.Articulo_Id
 END
 GO
 -- Inv_Ajuste_Costo_Verifica_Articulos (TArticuloXSucursal.AXS_Verifica_Articulos_Ajuste_Costos): the listed
 -- articles with their costs at the branch; Existe = 0 for an article the branch does not carry.
 CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Verifica_Articulos @Emp_Id int, @Suc_Id int, @Articulos varchar(max) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT L.Articulo_Id, A.Articulo_Nombre, ISNULL(S.AxS_Costo_Actual, 0) AS AxS_Costo_Actual,
         ISNULL(S.AxS_Costo_Actual_Dolar, 0) AS AxS_Costo_Actual_Dolar, ISNULL(S.AxS_Ultimo_Costo, 0) AS AxS_Ultimo_Costo,
         CASE WHEN S.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe
@@ -2627,9 +2627,8 @@ GO
 -- warehouse its parent is, with the parent's prices when it has none.
 CREATE PROCEDURE dbo.CU_Asociar_Articulo @Emp_Id int, @Codigo_Padre varchar(50), @Articulo_Id varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4,
-        AxS_Precio5, AxS_Precio6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5, AxS_Precio6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
     SELECT P.Emp_Id, P.Suc_Id, @Articulo_Id, P.AxS_Precio1, P.AxS_Precio2, P.AxS_Precio3, P.AxS_Precio4, P.AxS_Precio5,
         P.AxS_Precio6, P.AxS_Costo_Actual, P.AxS_Activo_Venta, GETDATE()
     FROM Articulo_x_Sucursal P
@@ -2648,7 +2647,7 @@ GO
 CREATE PROCEDURE dbo.CU_Asociar_Articulos_Variables @Emp_Id int, @Articulo_Base varchar(50), @Articulo_Variable varchar(50),
     @Caracteristicas bit, @Frecuentes bit AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF @Caracteristicas = 1
         INSERT INTO Caracteristica_x_Articulo (Emp_Id, Articulo_Id, CaracterSubGrupoDet_Id, Usuario_Id, Fecha_Ultima_Actualizacion)
         SELECT B.Emp_Id, @Articulo_Variable, B.CaracterSubGrupoDet_Id, B.Usuario_Id, GETDATE() FROM Caracteristica_x_Articulo B
@@ -2668,10 +2667,8 @@ GO
 CREATE PROCEDURE dbo.CU_Actualizar_Catalogo_Agencia_Proveedor @Emp_Id int, @Prov_Id int, @Agencia_Origen_Id int,
     @Agencia_Destino_Id int AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo, AxPA_Bonificacion_Monto,
-        AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Desc_Comercial, AxPA_Desc_Financiero, AxPA_Disponible,
-        AxPA_Factor_Empaque, AxPA_Fec_Actualizacion, AxPA_Parte, AxPA_Precio_Maximo)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo, AxPA_Bonificacion_Monto, AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Desc_Comercial, AxPA_Desc_Financiero, AxPA_Disponible, AxPA_Factor_Empaque, AxPA_Fec_Actualizacion, AxPA_Parte, AxPA_Precio_Maximo)
     SELECT O.Emp_Id, O.Articulo_Id, O.Prov_Id, @Agencia_Destino_Id, O.AxPA_Costo, O.AxPA_Bonificacion_Monto,
         O.AxPA_Impuesto_Especifico, O.AxPA_Monto_Estiba, O.AxPA_Desc_Comercial, O.AxPA_Desc_Financiero, O.AxPA_Disponible,
         O.AxPA_Factor_Empaque, GETDATE(), O.AxPA_Parte, O.AxPA_Precio_Maximo
@@ -2685,7 +2682,7 @@ GO
 -- the articles at their branches (a price of 0 leaves that price as it was).
 CREATE PROCEDURE dbo.Cambio_Precios_Carga_Masiva @Emp_Id int, @Precios_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Articulo_x_Sucursal SET
         AxS_Precio1 = CASE WHEN ISNULL(D.Detalle_Precio1, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio1 ELSE D.Detalle_Precio1 END,
         AxS_Precio2 = CASE WHEN ISNULL(D.Detalle_Precio2, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio2 ELSE D.Detalle_Precio2 END,
@@ -2703,7 +2700,7 @@ GO
 -- yet, and their lines.
 CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente @Emp_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Emp_Id, A.PedidoWeb_id, A.Suc_Id, A.Bodega_id, A.Cliente_Id, A.Usuario_Id, A.PedidoWeb_Fec_Transaccion
     FROM Inv_Pedido_Web_Encabezado A
     WHERE A.Emp_Id = @Emp_Id AND ISNULL(A.PedidoWeb_Procesado, 0) = 0
@@ -2712,7 +2709,7 @@ END
 GO
 CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente_Detalle @Emp_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT D.Emp_Id, D.PedidoWeb_id, D.Suc_Id, D.Detalle_id, D.Articulo_Id, D.Detalle_Cantidad
     FROM Inv_Pedido_Web_Detalle D
     INNER JOIN Inv_Pedido_Web_Encabezado A ON A.Emp_Id = D.Emp_Id AND A.Suc_Id = D.Suc_Id AND A.PedidoWeb_id = D.PedidoWeb_id
@@ -2726,10 +2723,8 @@ GO
 CREATE PROCEDURE dbo.CU_Copiar_Datos_Sucursal_Bodega @Emp_Id int, @Suc_Id int, @Bodega_Origen_Id int, @Tipo_Copia int,
     @Suc_Destino_Id int, @Bodega_Destino_Id int AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5,
-        AxS_Precio6, AxS_Margen1, AxS_Margen2, AxS_Margen3, AxS_Margen4, AxS_Margen5, AxS_Margen6, AxS_Costo_Actual,
-        AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5, AxS_Precio6, AxS_Margen1, AxS_Margen2, AxS_Margen3, AxS_Margen4, AxS_Margen5, AxS_Margen6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
     SELECT O.Emp_Id, @Suc_Destino_Id, O.Articulo_Id, O.AxS_Precio1, O.AxS_Precio2, O.AxS_Precio3, O.AxS_Precio4, O.AxS_Precio5,
         O.AxS_Precio6, O.AxS_Margen1, O.AxS_Margen2, O.AxS_Margen3, O.AxS_Margen4, O.AxS_Margen5, O.AxS_Margen6, O.AxS_Costo_Actual,
         O.AxS_Activo_Venta, GETDATE()
@@ -2748,7 +2743,7 @@ GO
 -- price of the customer's tier at the branch (tier 1 without a customer) and the warehouse stock.
 CREATE PROCEDURE dbo.INV_Prefactura_BuscarArt @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Nombre varchar(255), @Cliente_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Precio int = 1
     SELECT @Precio = ISNULL(Cliente_Precio, 1) FROM Cliente WHERE Emp_Id = @Emp_Id AND Cliente_Id = @Cliente_Id
     SELECT A.Articulo_Id, A.Articulo_Nombre,
