@@ -1094,7 +1094,7 @@ CREATE TABLE Chat_Sincroniza_Tablas (
 GO
 -- 011_WELVAVEXCatalogos/src/TSincronizacionTablas.vb:387
 CREATE TABLE Chat_Sincroniza_Tablas_Sucursal (
-    Tabla_Fec_Sincroniza varchar(255) NULL,
+    Tabla_Fec_Sincroniza datetime NULL,
     Emp_Id int NULL,
     Suc_Id int NULL,
     Tabla_Nombre varchar(255) NULL,
@@ -2755,5 +2755,99 @@ BEGIN
     LEFT JOIN Articulo_x_Bodega B ON B.Emp_Id = A.Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = A.Articulo_Id
     WHERE A.Emp_Id = @Emp_Id AND A.Articulo_Nombre LIKE '%' + @Nombre + '%'
     ORDER BY A.Articulo_Nombre
+END
+GO
+-- CU_Cliente_Frecuente_Reiniciar (TClienteFrecuente.Reiniciar_Plan): the cards of the plan start again
+-- with no points won or redeemed.
+CREATE PROCEDURE dbo.CU_Cliente_Frecuente_Reiniciar @Emp_Id int, @CF_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Cliente_Frecuente_Tarjeta SET CF_Tarjeta_Punto_Gl_Ganado = 0, CF_Tarjeta_Punto_Gl_Canjeado = 0,
+        CF_Tarjeta_Punto_Lc_Ganado = 0, CF_Tarjeta_Punto_Lc_Canjeado = 0, CF_Tarjeta_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id
+END
+GO
+-- Cliente_Frecuente_Asignar_Acciones (TCFSorteo.Asignar_Acciones): each card of the plan gets, for the draw,
+-- one action per Sorteo_Valor_Accion points it holds (won less redeemed); a draw that resets points
+-- redeems the points the actions used.
+CREATE PROCEDURE dbo.Cliente_Frecuente_Asignar_Acciones @Emp_Id int, @CF_Id int, @Sorteo_Id bigint AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Valor bigint = 0
+    DECLARE @Inicializa bit = 0
+    SELECT @Valor = ISNULL(Sorteo_Valor_Accion, 0), @Inicializa = ISNULL(Sorteo_Inicializa_Puntos, 0)
+    FROM Cliente_Frecuente_Sorteo WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+    IF @Valor <= 0 RETURN
+    DELETE FROM Cliente_Frecuente_Sorteo_Detalle WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+    INSERT INTO Cliente_Frecuente_Sorteo_Detalle (Emp_Id, CF_Id, Sorteo_Id, CF_Tarjeta_Id, Detalle_Accion)
+    SELECT T.Emp_Id, T.CF_Id, @Sorteo_Id, T.CF_Tarjeta_Id,
+        FLOOR((ISNULL(T.CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(T.CF_Tarjeta_Punto_Gl_Canjeado, 0)) / @Valor)
+    FROM Cliente_Frecuente_Tarjeta T
+    WHERE T.Emp_Id = @Emp_Id AND T.CF_Id = @CF_Id
+      AND ISNULL(T.CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(T.CF_Tarjeta_Punto_Gl_Canjeado, 0) >= @Valor
+    IF @Inicializa = 1
+        UPDATE Cliente_Frecuente_Tarjeta SET CF_Tarjeta_Punto_Gl_Canjeado = ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0)
+            + FLOOR((ISNULL(CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0)) / @Valor) * @Valor,
+            CF_Tarjeta_Fec_Actualizacion = GETDATE()
+        WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id
+          AND ISNULL(CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0) >= @Valor
+    UPDATE Cliente_Frecuente_Sorteo SET Sorteo_Ult_Fecha_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+END
+GO
+-- Comi_Comisiones_Calcular (TComision.CalcularComisiones): the commission's payment rows of the period's
+-- month (COMI_Comision_Pago, replaced): per branch and seller of the commission, the invoiced amount; it is
+-- commissionable when the branch's total falls in the branch's range, at the seller's percentage.
+CREATE PROCEDURE dbo.Comi_Comisiones_Calcular @Emp_Id int, @Comision_Id int, @Desde datetime, @Hasta datetime, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Ano int = YEAR(@Hasta)
+    DECLARE @Mes int = MONTH(@Hasta)
+    DELETE FROM COMI_Comision_Pago WHERE Emp_Id = @Emp_Id AND Comision_Id = @Comision_Id AND ComPago_Ano = @Ano AND ComPago_Mes = @Mes
+    INSERT INTO COMI_Comision_Pago (Emp_Id, Comision_Id, Suc_Id, Vendedor_Id, ComPago_Vend_Principal, ComPago_Monto_Vendido_Tot, ComPago_Porc_Sucursal, ComPago_Monto_Vendido, ComPago_Monto_Comisionable, ComPago_Porc_Comision, ComPago_Monto_Comision, Usuario_Id, ComPago_Fecha_Crea, ComPago_Ano, ComPago_Mes)
+    SELECT V.Emp_id, V.Comision_id, V.Suc_id, V.Vendedor_Id, 1, T.Total, S.Porcentaje, ISNULL(F.Vendido, 0),
+        CASE WHEN T.Total >= ISNULL(S.Comision_Rango_Minimo, 0) AND (ISNULL(S.Comision_Rango_Maximo, 0) = 0 OR T.Total <= S.Comision_Rango_Maximo)
+            THEN ISNULL(F.Vendido, 0) ELSE 0 END,
+        ISNULL(V.Porcentaje_Contado, 0),
+        CASE WHEN T.Total >= ISNULL(S.Comision_Rango_Minimo, 0) AND (ISNULL(S.Comision_Rango_Maximo, 0) = 0 OR T.Total <= S.Comision_Rango_Maximo)
+            THEN ROUND(ISNULL(F.Vendido, 0) * ISNULL(V.Porcentaje_Contado, 0) / 100, 2) ELSE 0 END,
+        @Usuario_Id, GETDATE(), @Ano, @Mes
+    FROM COMI_Comision_X_Vendedor V
+    INNER JOIN COMI_Comision_X_Sucursal S ON S.Emp_id = V.Emp_id AND S.Comision_id = V.Comision_id AND S.Suc_id = V.Suc_id
+    INNER JOIN (SELECT Suc_Id, SUM(ISNULL(Factura_Total, 0)) AS Total FROM Factura_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Factura_Fecha >= @Desde AND Factura_Fecha < DATEADD(day, 1, @Hasta) GROUP BY Suc_Id) T ON T.Suc_Id = V.Suc_id
+    LEFT JOIN (SELECT Suc_Id, Vendedor_Id, SUM(ISNULL(Factura_Total, 0)) AS Vendido FROM Factura_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Factura_Fecha >= @Desde AND Factura_Fecha < DATEADD(day, 1, @Hasta) GROUP BY Suc_Id, Vendedor_Id) F
+        ON F.Suc_Id = V.Suc_id AND F.Vendedor_Id = V.Vendedor_Id
+    WHERE V.Emp_id = @Emp_Id AND V.Comision_id = @Comision_Id
+END
+GO
+-- Genera_Archivo_Texto (TTipo_Articulo.GeneraArchivoTexto): the lines of the text file of an article type
+-- for a branch: its articles whose branch data changed since the date, with their price.
+CREATE PROCEDURE dbo.Genera_Archivo_Texto @Emp_Id int, @Suc_Id int, @Fecha datetime, @Tipo_Articulo_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT A.Articulo_Id, A.Articulo_Nombre, S.AxS_Precio1 AS Precio,
+        A.Articulo_Id + ';' + A.Articulo_Nombre + ';' + CAST(S.AxS_Precio1 AS varchar(30)) AS Linea
+    FROM Articulo A
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = A.Articulo_Id
+    WHERE A.Emp_Id = @Emp_Id AND A.Tipo_Articulo_Id = @Tipo_Articulo_Id AND ISNULL(S.AxS_Fec_Actualizacion, A.Articulo_Fec_Actualizacion) >= @Fecha
+    ORDER BY A.Articulo_Id
+END
+GO
+-- Inv_Articulo_Sin_Movimiento (TDescuento.Generar_Datos): at the listed branches, the articles with stock
+-- that have not sold for the given days, with the price the given discount percentage leaves.
+CREATE PROCEDURE dbo.Inv_Articulo_Sin_Movimiento @Emp_Id int, @Dias int, @Porc_Venta float, @Sucursales varchar(max) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT B.Suc_Id, A.Articulo_Id, A.Articulo_Nombre, SUM(ISNULL(B.AxB_Existencia, 0)) AS Existencia, MAX(B.AxB_Fec_Ult_Venta) AS Ultima_Venta,
+        MAX(S.AxS_Precio1) AS Precio, ROUND(MAX(S.AxS_Precio1) * (100 - @Porc_Venta) / 100, 2) AS Precio_Descuento, @Porc_Venta AS Porcentaje
+    FROM Articulo_x_Bodega B
+    INNER JOIN Articulo A ON A.Emp_Id = B.Emp_Id AND A.Articulo_Id = B.Articulo_Id
+    LEFT JOIN Articulo_x_Sucursal S ON S.Emp_Id = B.Emp_Id AND S.Suc_Id = B.Suc_Id AND S.Articulo_Id = B.Articulo_Id
+    WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Sucursales, ',') WHERE LTRIM(value) <> '')
+    GROUP BY B.Suc_Id, A.Articulo_Id, A.Articulo_Nombre
+    HAVING SUM(ISNULL(B.AxB_Existencia, 0)) > 0 AND (MAX(B.AxB_Fec_Ult_Venta) IS NULL OR MAX(B.AxB_Fec_Ult_Venta) < DATEADD(day, -@Dias, GETDATE()))
+    ORDER BY B.Suc_Id, A.Articulo_Id
 END
 GO

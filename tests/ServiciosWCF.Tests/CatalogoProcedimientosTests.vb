@@ -106,4 +106,25 @@ Public Class CatalogoProcedimientosTests
         Assert.Equal(150.0, CDbl(fila("Precio")))
         Assert.Equal(4.0, CDbl(fila("Existencia")))
     End Sub
+
+    <Fact>
+    Public Sub ArticulosSinMovimiento_ConElPrecioRebajado()
+        Filas(7907, "Articulo", {"Articulo_Id", "X7907", "Articulo_Nombre", "Quieto"}, {"Articulo_Id", "Y7907", "Articulo_Nombre", "Vendido"})
+        Filas(7907, "Articulo_x_Bodega", {"Suc_Id", 1, "Bodega_Id", 1, "Articulo_Id", "X7907", "AxB_Existencia", 3.0, "AxB_Fec_Ult_Venta", Today.AddDays(-100)},
+              {"Suc_Id", 1, "Bodega_Id", 1, "Articulo_Id", "Y7907", "AxB_Existencia", 2.0, "AxB_Fec_Ult_Venta", Today.AddDays(-1)})
+        Filas(7907, "Articulo_x_Sucursal", {"Suc_Id", 1, "Articulo_Id", "X7907", "AxS_Precio1", 200.0}, {"Suc_Id", 1, "Articulo_Id", "Y7907", "AxS_Precio1", 50.0})
+        Dim datos As New TRegDescuento With {.Emp_Id = 7907, .Dias_Antig = 30, .Porc_Venta = 10, .Sucursales = "1"}
+        Dim fila = New WCFCatalogoAux().Descuento_Generar_Datos(Token(), datos).Tables(0).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("X7907", CStr(fila("Articulo_Id")))
+        Assert.Equal(180.0, CDbl(fila("Precio_Descuento")))
+    End Sub
+
+    <Fact>
+    Public Sub ArchivoDeTexto_DeLosArticulosDelTipoCambiados()
+        Filas(7908, "Articulo", {"Articulo_Id", "T7908", "Articulo_Nombre", "Tipo cinco", "Tipo_Articulo_Id", 5}, {"Articulo_Id", "U7908", "Articulo_Nombre", "Otro tipo", "Tipo_Articulo_Id", 6})
+        Filas(7908, "Articulo_x_Sucursal", {"Suc_Id", 1, "Articulo_Id", "T7908", "AxS_Precio1", 150.0, "AxS_Fec_Actualizacion", Now},
+              {"Suc_Id", 1, "Articulo_Id", "U7908", "AxS_Precio1", 60.0, "AxS_Fec_Actualizacion", Now})
+        Dim lineas = New WCFCatalogo().Genera_Archivo_Texto(Token(), 7908, 1, Today.AddDays(-1), 5).Tables(0)
+        Assert.Equal({"T7908;Tipo cinco;150"}, lineas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Linea"))).ToArray())
+    End Sub
 End Class
