@@ -145,4 +145,34 @@ Public Class SeguridadHerenciaTests
         Assert.Equal(1, q.Data.Rows.Count)
         Assert.Equal(1, CInt(q.Data.Rows(0)("Suc_Id")))
     End Sub
+
+    <Fact>
+    Public Sub OpcionesDelRol_PasanASusUsuarios_CuandoSeHeredan()
+        Dim llave = Token()
+        Dim rol = NuevoRol(llave, 1, 2)
+        Dim usuario = NuevoUsuario(llave, 1)
+        Assert.Equal("", New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_x_Rol_Insert(llave, New TRegSegUsuarioXRol With {.Usuario_Id = usuario, .Rol_Id = rol}))
+        Call New WCFSeguridad().Seg_Menu_Opciones_Delete(llave, 1, 5012, 1)
+        Call New WCFSeguridad().Seg_Menu_Delete(llave, 1, 5012)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert(llave, New TRegSegMenu With {.Modulo_Id = 1, .Menu_Id = 5012, .Nombre = "Menu 5012", .Nombre_Corto = "M5012", .Url = "", .Url_Busqueda = "", .Imagen = "", .Url_Detalle = ""}))
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Opciones_Insert(llave, New TRegSegMenuOpciones With {.Modulo_Id = 1, .Menu_Id = 5012, .Opcion_Id = 1, .Nombre = "Opcion 5012", .Url = "", .Imagen = ""}))
+        Dim parametros = New WCFSeguridad().Parametros_Seguridad_ListKey(llave)
+        Dim antes = parametros.Heredar_Permisos_Usuarios_Rol
+        parametros.Heredar_Permisos_Usuarios_Rol = True
+        Assert.Equal("", New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros))
+        Try
+            Dim datos As New DataTable
+            For Each columna In {"Modulo_Id", "Menu_Id", "Opcion_Id", "Rol_Id"}
+                datos.Columns.Add(columna, GetType(Integer))
+            Next
+            Dim eliminar = datos.Clone()
+            datos.Rows.Add(1, 5012, 1, rol)
+            Assert.Equal("", New WELVAVEX.ControlBussness.TSeguridad().Seg_Menu_Opciones_Insert_Permisos_x_Rol_Heredado(llave, datos, eliminar, rol))
+            Dim opciones = New WCFSeguridad().Seg_Menu_Opciones_List_Con_Permisos_x_Usuario(llave, 1, rol, usuario).Tables(0)
+            Assert.Equal(1, CInt(opciones.Select("Opcion_Id = 1 AND Menu_Id = 5012").Single()("TienePermiso")))
+        Finally
+            parametros.Heredar_Permisos_Usuarios_Rol = antes
+            Call New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros)
+        End Try
+    End Sub
 End Class
