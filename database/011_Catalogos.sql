@@ -2569,7 +2569,7 @@ BEGIN
     SELECT @Detalle_Id = MIN(Detalle_Id) FROM Sucursal_Resolucion
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo
       AND Resolucion_Estado = 'PE' AND (Resolucion_Fec_Vencimiento IS NULL OR Resolucion_Fec_Vencimiento > GETDATE())
-    IF @Detalle_Id IS NULL RETURN
+    IF @Detalle_Id IS NULL RETURN;
     UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'IN', Fec_Ult_Actualizacion = GETDATE()
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo AND Resolucion_Estado = 'AC'
     UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'AC', Fec_Ult_Actualizacion = GETDATE(),
@@ -2777,7 +2777,7 @@ BEGIN
     DECLARE @Inicializa bit = 0
     SELECT @Valor = ISNULL(Sorteo_Valor_Accion, 0), @Inicializa = ISNULL(Sorteo_Inicializa_Puntos, 0)
     FROM Cliente_Frecuente_Sorteo WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
-    IF @Valor <= 0 RETURN
+    IF @Valor <= 0 RETURN;
     DELETE FROM Cliente_Frecuente_Sorteo_Detalle WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
     INSERT INTO Cliente_Frecuente_Sorteo_Detalle (Emp_Id, CF_Id, Sorteo_Id, CF_Tarjeta_Id, Detalle_Accion)
     SELECT T.Emp_Id, T.CF_Id, @Sorteo_Id, T.CF_Tarjeta_Id,

@@ -155,6 +155,27 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub Resolucion_ActivaLaPendienteSiguiente_YVenceLaActual()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Sucursal_Resolucion Where Emp_Id = @p0", vEmpresa)
+        For Each vFila In {New Object() {1, "AC", 1, 100, Today.AddYears(1)}, New Object() {2, "PE", 101, 200, Today.AddYears(1)},
+                           New Object() {3, "PE", 201, 300, Today.AddYears(1)}}
+            Escalar("Insert Into Sucursal_Resolucion (Emp_Id, Suc_Id, SubDoc_Tipo_Consecutivo, Detalle_Id, Resolucion_Estado, Resolucion_Doc_Inicio, Resolucion_Doc_Final, Resolucion_Fec_Vencimiento) " &
+                    "Values (@p0, 1, 'FAC', @p1, @p2, @p3, @p4, @p5)", vEmpresa, vFila(0), vFila(1), vFila(2), vFila(3), vFila(4))
+        Next
+        Dim vResolucion As New TSucursalResolucion(Conexion())
+        vResolucion.Col.Emp_Id = vEmpresa
+        vResolucion.Col.Suc_Id = 1
+        vResolucion.Col.SubDoc_Tipo_Consecutivo = "FAC"
+        Assert.True(vResolucion.Activa_Resolucion_Sucursal(), vResolucion.MSG_Error)
+        ' The reload gives the new active range, which starts numbering at its first document.
+        Assert.Equal(2, vResolucion.Col.Detalle_Id)
+        Assert.Equal(101L, CLng(Escalar("Select Resolucion_Doc_Sig_Numero From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 2", vEmpresa)))
+        Assert.Equal("IN", CStr(Escalar("Select Resolucion_Estado From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 1", vEmpresa)))
+        Assert.Equal("PE", CStr(Escalar("Select Resolucion_Estado From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 3", vEmpresa)))
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
