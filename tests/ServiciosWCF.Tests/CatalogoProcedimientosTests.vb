@@ -127,4 +127,16 @@ Public Class CatalogoProcedimientosTests
         Dim lineas = New WCFCatalogo().Genera_Archivo_Texto(Token(), 7908, 1, Today.AddDays(-1), 5).Tables(0)
         Assert.Equal({"T7908;Tipo cinco;150"}, lineas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Linea"))).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub VariacionesDelArticulo_TomanSusCaracteristicasYPreguntas()
+        Filas(7909, "Articulo", {"Articulo_Id", "B7909", "Articulo_Nombre", "Camisa", "Articulo_Variable_Conjunto", "B7909"},
+              {"Articulo_Id", "V7909", "Articulo_Nombre", "Camisa roja", "Articulo_Variable_Conjunto", "B7909"})
+        Filas(7909, "Caracteristica_x_Articulo", {"Articulo_Id", "B7909", "CaracterSubGrupoDet_Id", 4, "Usuario_Id", 1})
+        Filas(7909, "Articulo_PregFrecuentes", {"Articulo_Id", "B7909", "PregFrec_id", 1, "PregFrec_Descripcion", "¿Talla?", "PregFrec_Orden", 1})
+        Dim filtro As New ParamFilter With {.Empresa = 7909, .Articulo = "B7909", .TipoFiltro = TParam.CodigoPrincipal}
+        Assert.Equal("", New WELVAVEX.ControlBussness.TCatalogo().Crear_Asociaciones_Variables(Token(), filtro, True, True))
+        Assert.Equal(4, CInt(Leer("Caracteristica_x_Articulo", 7909).Select("Articulo_Id = 'V7909'").Single()("CaracterSubGrupoDet_Id")))
+        Assert.Equal("¿Talla?", CStr(Leer("Articulo_PregFrecuentes", 7909).Select("Articulo_Id = 'V7909'").Single()("PregFrec_Descripcion")))
+    End Sub
 End Class
