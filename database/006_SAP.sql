@@ -319,3 +319,23 @@ ALTER TABLE Vendedor ADD Vendedor_Nombre_Completo varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Activo bit NULL
 GO
+-- Counters and functions (issue 33)
+-- Contador_Cadena: the counters of CU_Contador_Cadena_Control, per company, chain and name
+-- (CLIENTE, PROVEEDOR, VENDEDOR); Valor is the last number given.
+CREATE TABLE Contador_Cadena (
+    Emp_Id int NOT NULL,
+    Cadena_Id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_Id, Cadena_Id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.CU_Contador_Cadena_Control @Emp_Id int, @Cadena_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Contador_Cadena SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Cadena (Emp_Id, Cadena_Id, Nombre, Valor) VALUES (@Emp_Id, @Cadena_Id, @Nombre, 1)
+    SELECT Valor FROM Contador_Cadena WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
+END
+GO

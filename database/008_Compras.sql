@@ -147,3 +147,17 @@ CREATE TABLE Articulo_Prov_Agencia_Descuento (
     Detalle_Fecha_Final varchar(8) NULL
 )
 GO
+-- Counters and functions (issue 33)
+-- EsquemaEmail: the mail templates, one row per section and position of a mail type (TSugerido.EnviarEmail,
+-- 025 TOrdenLocal/TOrdenExterior, 020 TEnvioCorreo.Genera_HTML, 027 TGeneral through ufn_EsquemaEmail).
+CREATE TABLE EsquemaEmail (
+    Email_Tipo int NOT NULL,
+    Email_Seccion int NOT NULL,
+    Email_Posicion int NOT NULL,
+    Email_Html varchar(max) NULL,
+    Email_Etiquetas varchar(500) NULL,
+    Email_Cambiar_Posicion bit NULL,
+    Email_Parametros int NULL,
+    PRIMARY KEY (Email_Tipo, Email_Seccion, Email_Posicion)
+)
+GO

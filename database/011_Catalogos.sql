@@ -450,3 +450,84 @@ ALTER TABLE Vendedor ADD Vendedor_Apellido1 varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido2 varchar(255) NULL
 GO
+-- Counters and functions (issue 33)
+-- Contador_Empresa: the counters of CU_Contador_Control, per company and name (VARIACION); Valor is the last
+-- number given.
+CREATE TABLE Contador_Empresa (
+    Emp_Id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_Id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.CU_Contador_Control @Emp_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Contador_Empresa SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Empresa (Emp_Id, Nombre, Valor) VALUES (@Emp_Id, @Nombre, 1)
+    SELECT Valor FROM Contador_Empresa WHERE Emp_Id = @Emp_Id AND Nombre = @Nombre
+END
+GO
+-- Contador_Sucursal: the branch counters (PREVENTA, PEDIDOWEB, ...); Valor is the next number to give, as
+-- 020 TPreventa.ContadorSucursal_Siguiente reads it without taking it.
+CREATE TABLE Contador_Sucursal (
+    Emp_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.PV_Contador_Sucursal_Control @Emp_Id int, @Suc_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Contador_Sucursal SET Valor = Valor + 1 WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Sucursal (Emp_id, Suc_id, Nombre, Valor) VALUES (@Emp_Id, @Suc_Id, @Nombre, 2)
+    SELECT Valor - 1 AS Valor FROM Contador_Sucursal WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Nombre = @Nombre
+END
+GO
+-- The branches a role may be given, with their levels, chain, type and zone: all with no parent role (0),
+-- else those whose branch, company and chain its parent holds (as TSucursal.ObtenerSucursalesLocalizacion_x_Rol
+-- by company); Marcada: the role has the branch.
+CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS TABLE AS RETURN (
+    SELECT A.Emp_Id, A.Emp_Nombre, B.Nivel1_Id, B.Nivel1_Nombre, C.Nivel2_Id, C.Nivel2_Nombre, D.Nivel3_Id, D.Nivel3_Nombre,
+           E.Suc_Id, E.Suc_Nombre, G.Cadena_Id, G.Cadena_Nombre, H.TipoSucursal_Id, H.TipoSucursal_Nombre,
+           I.Zona_Id, I.Zona_Nombre, E.Suc_Activo,
+           CAST(CASE WHEN R.Rol_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
+    FROM Sucursal E
+    INNER JOIN Empresa A ON A.Emp_Id = E.Emp_Id
+    INNER JOIN Nivel1 B ON B.Emp_Id = E.Emp_Id AND B.Nivel1_Id = E.Nivel1_Id
+    INNER JOIN Nivel2 C ON C.Emp_Id = E.Emp_Id AND C.Nivel1_Id = E.Nivel1_Id AND C.Nivel2_Id = E.Nivel2_Id
+    INNER JOIN Nivel3 D ON D.Emp_Id = E.Emp_Id AND D.Nivel1_Id = E.Nivel1_Id AND D.Nivel2_Id = E.Nivel2_Id AND D.Nivel3_Id = E.Nivel3_Id
+    INNER JOIN Cadena G ON G.Emp_Id = E.Emp_Id AND G.Cadena_Id = E.Cadena_Id
+    INNER JOIN Tipo_Sucursal H ON H.Emp_Id = E.Emp_Id AND H.TipoSucursal_Id = E.TipoSucursal_Id
+    INNER JOIN Zona I ON I.Emp_Id = E.Emp_Id AND I.Zona_Id = E.Zona_Id
+    LEFT JOIN Seg_Sucursal_x_Rol R ON R.Emp_Id = E.Emp_Id AND R.Suc_Id = E.Suc_Id AND R.Rol_Id = @Rol_Id
+    WHERE E.Suc_Id > 0 AND (@Rol_Padre = 0 OR (
+        EXISTS (SELECT 1 FROM Seg_Sucursal_x_Rol F WHERE F.Emp_Id = E.Emp_Id AND F.Suc_Id = E.Suc_Id AND F.Rol_Id = @Rol_Padre)
+        AND EXISTS (SELECT 1 FROM Seg_Empresa_x_Rol J WHERE J.Emp_Id = E.Emp_Id AND J.Rol_Id = @Rol_Padre)
+        AND EXISTS (SELECT 1 FROM Seg_Cadena_x_Rol K WHERE K.Emp_Id = E.Emp_Id AND K.Cadena_Id = E.Cadena_Id AND K.Rol_Id = @Rol_Padre)))
+)
+GO
+-- The branches of a user's role, with the same columns; Marcada: the user has the branch.
+CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RETURN (
+    SELECT A.Emp_Id, A.Emp_Nombre, B.Nivel1_Id, B.Nivel1_Nombre, C.Nivel2_Id, C.Nivel2_Nombre, D.Nivel3_Id, D.Nivel3_Nombre,
+           E.Suc_Id, E.Suc_Nombre, G.Cadena_Id, G.Cadena_Nombre, H.TipoSucursal_Id, H.TipoSucursal_Nombre,
+           I.Zona_Id, I.Zona_Nombre, E.Suc_Activo,
+           CAST(CASE WHEN X.Usuario_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
+    FROM Seg_Usuario U
+    INNER JOIN Seg_Sucursal_x_Rol F ON F.Rol_Id = U.Rol_Id
+    INNER JOIN Sucursal E ON E.Emp_Id = F.Emp_Id AND E.Suc_Id = F.Suc_Id
+    INNER JOIN Empresa A ON A.Emp_Id = E.Emp_Id
+    INNER JOIN Nivel1 B ON B.Emp_Id = E.Emp_Id AND B.Nivel1_Id = E.Nivel1_Id
+    INNER JOIN Nivel2 C ON C.Emp_Id = E.Emp_Id AND C.Nivel1_Id = E.Nivel1_Id AND C.Nivel2_Id = E.Nivel2_Id
+    INNER JOIN Nivel3 D ON D.Emp_Id = E.Emp_Id AND D.Nivel1_Id = E.Nivel1_Id AND D.Nivel2_Id = E.Nivel2_Id AND D.Nivel3_Id = E.Nivel3_Id
+    INNER JOIN Cadena G ON G.Emp_Id = E.Emp_Id AND G.Cadena_Id = E.Cadena_Id
+    INNER JOIN Tipo_Sucursal H ON H.Emp_Id = E.Emp_Id AND H.TipoSucursal_Id = E.TipoSucursal_Id
+    INNER JOIN Zona I ON I.Emp_Id = E.Emp_Id AND I.Zona_Id = E.Zona_Id
+    LEFT JOIN Seg_Sucursal_x_Usuario X ON X.Emp_Id = E.Emp_Id AND X.Suc_Id = E.Suc_Id AND X.Usuario_Id = U.Usuario_Id
+    WHERE U.Usuario_Id = @Usuario_Id
+)
+GO

@@ -447,3 +447,15 @@ CREATE TABLE Monedas (
     Codigo varchar(255) NULL
 )
 GO
+-- Counters and functions (issue 33)
+-- The next number of a chain's counter in cxc_Contadores (Empresa holds the chain), whose Value is the next
+-- number to give, as TCXCCliente.Obtener_Siguiente_Id / Actualizar_Siguiente_Id keep it.
+CREATE PROCEDURE dbo.CXC_SigContador_LDCOM @Cadena_Id int, @Nombre varchar(255) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE cxc_Contadores SET Value = Value + 1, Fecha_Actualizacion = GETDATE() WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO cxc_Contadores (Empresa, Nombre, Value, Fecha_Actualizacion) VALUES (@Cadena_Id, @Nombre, 2, GETDATE())
+    SELECT Value - 1 AS Valor FROM cxc_Contadores WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+END
+GO

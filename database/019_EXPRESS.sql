@@ -118,3 +118,23 @@ CREATE TABLE Exp_Orden_Encabezado (
     PRIMARY KEY (Emp_Id, CC_Id, Orden_Id)
 )
 GO
+-- Counters and functions (issue 33)
+-- Exp_Contador_CallCenter: the counters of Exp_Contador_CallCenter_Control, per company, call centre and name
+-- (ORDEN); Valor is the last number given.
+CREATE TABLE Exp_Contador_CallCenter (
+    Emp_Id int NOT NULL,
+    CC_Id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_Id, CC_Id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.Exp_Contador_CallCenter_Control @Emp_Id int, @CC_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Exp_Contador_CallCenter SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND CC_Id = @CC_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Exp_Contador_CallCenter (Emp_Id, CC_Id, Nombre, Valor) VALUES (@Emp_Id, @CC_Id, @Nombre, 1)
+    SELECT Valor FROM Exp_Contador_CallCenter WHERE Emp_Id = @Emp_Id AND CC_Id = @CC_Id AND Nombre = @Nombre
+END
+GO

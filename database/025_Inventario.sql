@@ -62,3 +62,20 @@ CREATE TABLE Inv_Cola_Comprometido (
     Documento_Id bigint NULL
 )
 GO
+-- Counters and functions (issue 33)
+-- A comma list of article codes as rows (TMovimiento.ValidaExcelMasivo).
+CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT value AS Id FROM STRING_SPLIT(@Lista, ',') WHERE value <> ''
+)
+GO
+-- The "Emp,Suc,Bod,Doc|..." list of sales documents (TNotaCreditoEncabezado) as rows.
+CREATE FUNCTION dbo.FN_Tabla_Emp_Suc_Bod_Doc(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT CAST(LEFT(V, P1 - 1) AS int) AS Emp_Id,
+           CAST(SUBSTRING(V, P1 + 1, P2 - P1 - 1) AS int) AS Suc_Id,
+           CAST(SUBSTRING(V, P2 + 1, P3 - P2 - 1) AS int) AS Bod_Id,
+           CAST(SUBSTRING(V, P3 + 1, 20) AS bigint) AS Doc_Id
+    FROM (SELECT V, P1, P2, CHARINDEX(',', V, P2 + 1) AS P3
+          FROM (SELECT V, P1, CHARINDEX(',', V, P1 + 1) AS P2
+                FROM (SELECT value AS V, CHARINDEX(',', value) AS P1 FROM STRING_SPLIT(@Lista, '|') WHERE value <> '') A) B) C
+)
+GO

@@ -165,3 +165,59 @@ ALTER TABLE PL_Empleados ADD Antiguedad_Reconocida int NULL
 GO
 ALTER TABLE PL_Empleados ADD ReportaAJefe int NULL
 GO
+-- Counters and functions (issue 33)
+CREATE PROCEDURE dbo.PL_ConsecutivoWeb @Empresa int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE PL_Consecutivos SET Valor = Valor + 1 WHERE Empresa = @Empresa AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO PL_Consecutivos (Empresa, Nombre, Valor) VALUES (@Empresa, @Nombre, 1)
+    SELECT Valor AS Consecutivo FROM PL_Consecutivos WHERE Empresa = @Empresa AND Nombre = @Nombre
+END
+GO
+-- CB_ContadoresWeb: the counters of CB_SigContadorWEB, per company and name (AUXILIARES); Valor is the last
+-- number given.
+CREATE TABLE CB_ContadoresWeb (
+    Empresa int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Empresa, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.CB_SigContadorWEB @Empresa int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE CB_ContadoresWeb SET Valor = Valor + 1 WHERE Empresa = @Empresa AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO CB_ContadoresWeb (Empresa, Nombre, Valor) VALUES (@Empresa, @Nombre, 1)
+    SELECT Valor FROM CB_ContadoresWeb WHERE Empresa = @Empresa AND Nombre = @Nombre
+END
+GO
+-- The active employees whose requests an employee approves (ReportarA) or approves as their boss (ReportaAJefe).
+CREATE FUNCTION dbo.FN_Tabla_RH_AprobacionEmpleado(@Empresa int, @Empleado int) RETURNS TABLE AS RETURN (
+    SELECT Empresa, Empleado FROM PL_Empleados WHERE Empresa = @Empresa AND ReportarA = @Empleado AND Estado = 'A'
+)
+GO
+CREATE FUNCTION dbo.FN_Tabla_RH_AprobacionEmpleadoJefe(@Empresa int, @Empleado int) RETURNS TABLE AS RETURN (
+    SELECT Empresa, Empleado FROM PL_Empleados WHERE Empresa = @Empresa AND ReportaAJefe = @Empleado AND Estado = 'A'
+)
+GO
+-- An employee's salary: SB the base salary; SN the net pay (incomes less deductions) of the last payroll paid.
+CREATE FUNCTION dbo.FPL_GetSalario(@Empresa int, @Empleado int, @Tipo varchar(5)) RETURNS money AS
+BEGIN
+    IF @Tipo = 'SN'
+        RETURN (SELECT SUM(CASE WHEN H.Tipo = 'I' THEN H.Monto ELSE -H.Monto END) FROM PL_SalarioHisto H
+                WHERE H.empresa = @Empresa AND H.empleado = @Empleado
+                  AND H.NumNomina = (SELECT MAX(NumNomina) FROM PL_SalarioHisto WHERE empresa = @Empresa AND empleado = @Empleado))
+    RETURN (SELECT SalarioBase FROM PL_Empleados WHERE Empresa = @Empresa AND Empleado = @Empleado)
+END
+GO
+-- An employee's location: area-department-section-office names, as TAutogestion.List_Ubicaciones joins them.
+CREATE FUNCTION dbo.FPL_Ubicacion(@Empresa int, @Area int, @Depto int, @Seccion int, @Oficina int) RETURNS varchar(500) AS
+BEGIN
+    RETURN (SELECT ISNULL((SELECT Descripcion FROM PL_Areas WHERE Id = @Area), '') + '-'
+        + ISNULL((SELECT Descripcion FROM PL_Departamentos WHERE Empresa = @Empresa AND Area = @Area AND Id = @Depto), '') + '-'
+        + ISNULL((SELECT Descripcion FROM PL_Secciones WHERE Empresa = @Empresa AND Area = @Area AND Depto = @Depto AND id = @Seccion), '') + '-'
+        + ISNULL((SELECT Descripcion FROM PL_Oficinas WHERE Empresa = @Empresa AND Area = @Area AND Depto = @Depto AND Seccion = @Seccion AND id = @Oficina), ''))
+END
+GO

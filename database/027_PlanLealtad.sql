@@ -10,3 +10,10 @@ CREATE TABLE Monedero_Tarjeta_X_Laboratorio (
     PRIMARY KEY (Emp_Id, MonederoTarj_Id, Laboratorio_Id)
 )
 GO
+-- Counters and functions (issue 33)
+-- The template rows of a mail type (TGeneral.HTML_Correo_*).
+CREATE FUNCTION dbo.ufn_EsquemaEmail(@Email_Tipo int) RETURNS TABLE AS RETURN (
+    SELECT Email_Seccion, Email_Posicion, Email_Html, Email_Etiquetas, Email_Cambiar_Posicion
+    FROM EsquemaEmail WHERE Email_Tipo = @Email_Tipo
+)
+GO

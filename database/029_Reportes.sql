@@ -37,3 +37,11 @@ CREATE TABLE Estadistica_Vta_Dia_Sucursal (
     PRIMARY KEY (Emp_Id, Suc_Id, Fecha_Id)
 )
 GO
+-- Counters and functions (issue 33)
+-- The "Suc,Bod|Suc,Bod|" list of warehouses a report takes, as rows.
+CREATE FUNCTION dbo.FN_Tabla_Bodega(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT CAST(LEFT(value, CHARINDEX(',', value) - 1) AS int) AS Suc_Id,
+           CAST(SUBSTRING(value, CHARINDEX(',', value) + 1, 20) AS int) AS Bod_Id
+    FROM STRING_SPLIT(@Lista, '|') WHERE value <> ''
+)
+GO
