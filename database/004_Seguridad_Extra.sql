@@ -55,7 +55,7 @@ CREATE TABLE PL_Consecutivos (
 GO
 CREATE PROCEDURE dbo.PL_Consecutivo @Empresa int = 0 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE PL_Consecutivos SET Valor = Valor + 1 WHERE Empresa = @Empresa AND Nombre = ''
     IF @@ROWCOUNT = 0
         INSERT INTO PL_Consecutivos (Empresa, Nombre, Valor) VALUES (@Empresa, '', 1)
@@ -72,7 +72,7 @@ GO
 -- The companies and chains a role may be given: all with no parent role (0), else those of its parent;
 -- Marcada: the role has the chain.
 CREATE FUNCTION dbo.FN_Seg_EmpCad_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS TABLE AS RETURN (
-    SELECT E.Emp_Id, E.Emp_Nombre, C.Cadena_Id, C.Cadena_Nombre,
+    SELECT E.Emp_Id, CAST(E.Emp_Nombre AS varchar(100)) AS Emp_Nombre, C.Cadena_Id, CAST(C.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre,
            CAST(CASE WHEN R.Rol_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
     FROM Empresa E
     INNER JOIN Cadena C ON C.Emp_Id = E.Emp_Id
@@ -83,7 +83,7 @@ CREATE FUNCTION dbo.FN_Seg_EmpCad_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS TAB
 GO
 -- The companies and chains of a user's role; Marcada: the user has the chain.
 CREATE FUNCTION dbo.FN_Seg_EmpCad_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RETURN (
-    SELECT E.Emp_Id, E.Emp_Nombre, C.Cadena_Id, C.Cadena_Nombre,
+    SELECT E.Emp_Id, CAST(E.Emp_Nombre AS varchar(100)) AS Emp_Nombre, C.Cadena_Id, CAST(C.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre,
            CAST(CASE WHEN X.Usuario_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
     FROM Seg_Usuario U
     INNER JOIN Seg_Cadena_x_Rol P ON P.Rol_Id = U.Rol_Id

@@ -332,7 +332,7 @@ CREATE TABLE Contador_Cadena (
 GO
 CREATE PROCEDURE dbo.CU_Contador_Cadena_Control @Emp_Id int, @Cadena_Id int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Contador_Cadena SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO Contador_Cadena (Emp_Id, Cadena_Id, Nombre, Valor) VALUES (@Emp_Id, @Cadena_Id, @Nombre, 1)

@@ -462,7 +462,7 @@ CREATE TABLE Contador_Empresa (
 GO
 CREATE PROCEDURE dbo.CU_Contador_Control @Emp_Id int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Contador_Empresa SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO Contador_Empresa (Emp_Id, Nombre, Valor) VALUES (@Emp_Id, @Nombre, 1)
@@ -481,7 +481,7 @@ CREATE TABLE Contador_Sucursal (
 GO
 CREATE PROCEDURE dbo.PV_Contador_Sucursal_Control @Emp_Id int, @Suc_Id int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Contador_Sucursal SET Valor = Valor + 1 WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO Contador_Sucursal (Emp_id, Suc_id, Nombre, Valor) VALUES (@Emp_Id, @Suc_Id, @Nombre, 2)
@@ -492,9 +492,9 @@ GO
 -- else those whose branch, company and chain its parent holds (as TSucursal.ObtenerSucursalesLocalizacion_x_Rol
 -- by company); Marcada: the role has the branch.
 CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS TABLE AS RETURN (
-    SELECT A.Emp_Id, A.Emp_Nombre, B.Nivel1_Id, B.Nivel1_Nombre, C.Nivel2_Id, C.Nivel2_Nombre, D.Nivel3_Id, D.Nivel3_Nombre,
-           E.Suc_Id, E.Suc_Nombre, G.Cadena_Id, G.Cadena_Nombre, H.TipoSucursal_Id, H.TipoSucursal_Nombre,
-           I.Zona_Id, I.Zona_Nombre, E.Suc_Activo,
+    SELECT A.Emp_Id, CAST(A.Emp_Nombre AS varchar(100)) AS Emp_Nombre, B.Nivel1_Id, CAST(B.Nivel1_Nombre AS varchar(100)) AS Nivel1_Nombre, C.Nivel2_Id, CAST(C.Nivel2_Nombre AS varchar(100)) AS Nivel2_Nombre, D.Nivel3_Id, CAST(D.Nivel3_Nombre AS varchar(100)) AS Nivel3_Nombre,
+           E.Suc_Id, CAST(E.Suc_Nombre AS varchar(100)) AS Suc_Nombre, G.Cadena_Id, CAST(G.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre, H.TipoSucursal_Id, CAST(H.TipoSucursal_Nombre AS varchar(100)) AS TipoSucursal_Nombre,
+           I.Zona_Id, CAST(I.Zona_Nombre AS varchar(100)) AS Zona_Nombre, E.Suc_Activo,
            CAST(CASE WHEN R.Rol_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
     FROM Sucursal E
     INNER JOIN Empresa A ON A.Emp_Id = E.Emp_Id
@@ -513,9 +513,9 @@ CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS 
 GO
 -- The branches of a user's role, with the same columns; Marcada: the user has the branch.
 CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RETURN (
-    SELECT A.Emp_Id, A.Emp_Nombre, B.Nivel1_Id, B.Nivel1_Nombre, C.Nivel2_Id, C.Nivel2_Nombre, D.Nivel3_Id, D.Nivel3_Nombre,
-           E.Suc_Id, E.Suc_Nombre, G.Cadena_Id, G.Cadena_Nombre, H.TipoSucursal_Id, H.TipoSucursal_Nombre,
-           I.Zona_Id, I.Zona_Nombre, E.Suc_Activo,
+    SELECT A.Emp_Id, CAST(A.Emp_Nombre AS varchar(100)) AS Emp_Nombre, B.Nivel1_Id, CAST(B.Nivel1_Nombre AS varchar(100)) AS Nivel1_Nombre, C.Nivel2_Id, CAST(C.Nivel2_Nombre AS varchar(100)) AS Nivel2_Nombre, D.Nivel3_Id, CAST(D.Nivel3_Nombre AS varchar(100)) AS Nivel3_Nombre,
+           E.Suc_Id, CAST(E.Suc_Nombre AS varchar(100)) AS Suc_Nombre, G.Cadena_Id, CAST(G.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre, H.TipoSucursal_Id, CAST(H.TipoSucursal_Nombre AS varchar(100)) AS TipoSucursal_Nombre,
+           I.Zona_Id, CAST(I.Zona_Nombre AS varchar(100)) AS Zona_Nombre, E.Suc_Activo,
            CAST(CASE WHEN X.Usuario_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
     FROM Seg_Usuario U
     INNER JOIN Seg_Sucursal_x_Rol F ON F.Rol_Id = U.Rol_Id

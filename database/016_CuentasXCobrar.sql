@@ -452,7 +452,7 @@ GO
 -- number to give, as TCXCCliente.Obtener_Siguiente_Id / Actualizar_Siguiente_Id keep it.
 CREATE PROCEDURE dbo.CXC_SigContador_LDCOM @Cadena_Id int, @Nombre varchar(255) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE cxc_Contadores SET Value = Value + 1, Fecha_Actualizacion = GETDATE() WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO cxc_Contadores (Empresa, Nombre, Value, Fecha_Actualizacion) VALUES (@Cadena_Id, @Nombre, 2, GETDATE())

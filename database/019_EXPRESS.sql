@@ -131,7 +131,7 @@ CREATE TABLE Exp_Contador_CallCenter (
 GO
 CREATE PROCEDURE dbo.Exp_Contador_CallCenter_Control @Emp_Id int, @CC_Id int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Exp_Contador_CallCenter SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND CC_Id = @CC_Id AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO Exp_Contador_CallCenter (Emp_Id, CC_Id, Nombre, Valor) VALUES (@Emp_Id, @CC_Id, @Nombre, 1)

@@ -65,7 +65,7 @@ GO
 -- Counters and functions (issue 33)
 -- A comma list of article codes as rows (TMovimiento.ValidaExcelMasivo).
 CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
-    SELECT value AS Id FROM STRING_SPLIT(@Lista, ',') WHERE value <> ''
+    SELECT CAST(value AS varchar(50)) AS Id FROM STRING_SPLIT(@Lista, ',') WHERE value <> ''
 )
 GO
 -- The "Emp,Suc,Bod,Doc|..." list of sales documents (TNotaCreditoEncabezado) as rows.

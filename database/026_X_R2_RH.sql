@@ -168,7 +168,7 @@ GO
 -- Counters and functions (issue 33)
 CREATE PROCEDURE dbo.PL_ConsecutivoWeb @Empresa int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE PL_Consecutivos SET Valor = Valor + 1 WHERE Empresa = @Empresa AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO PL_Consecutivos (Empresa, Nombre, Valor) VALUES (@Empresa, @Nombre, 1)
@@ -186,7 +186,7 @@ CREATE TABLE CB_ContadoresWeb (
 GO
 CREATE PROCEDURE dbo.CB_SigContadorWEB @Empresa int, @Nombre varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE CB_ContadoresWeb SET Valor = Valor + 1 WHERE Empresa = @Empresa AND Nombre = @Nombre
     IF @@ROWCOUNT = 0
         INSERT INTO CB_ContadoresWeb (Empresa, Nombre, Valor) VALUES (@Empresa, @Nombre, 1)

@@ -13,7 +13,8 @@ GO
 -- Counters and functions (issue 33)
 -- The template rows of a mail type (TGeneral.HTML_Correo_*).
 CREATE FUNCTION dbo.ufn_EsquemaEmail(@Email_Tipo int) RETURNS TABLE AS RETURN (
-    SELECT Email_Seccion, Email_Posicion, Email_Html, Email_Etiquetas, Email_Cambiar_Posicion
+    SELECT Email_Seccion, Email_Posicion, CAST(Email_Html AS varchar(max)) AS Email_Html,
+           CAST(Email_Etiquetas AS varchar(500)) AS Email_Etiquetas, Email_Cambiar_Posicion
     FROM EsquemaEmail WHERE Email_Tipo = @Email_Tipo
 )
 GO
