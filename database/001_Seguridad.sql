@@ -1,6 +1,7 @@
 -- Seguridad tables (004_WELVAVEXSeguridad, 015 TSeguridad*, 003 TParametrosSeguridad, 011 TLicencia),
 -- read from the columns the code selects, inserts and updates. SQL Server script; one statement per batch.
 CREATE TABLE Seg_Usuario (
+    Nivel1_id int NULL,
     Usuario_Id int NOT NULL PRIMARY KEY,
     Rol_Id int NULL,
     Usuario_Nombre varchar(100) NULL,
@@ -303,6 +304,7 @@ CREATE TABLE Seg_Sucursal_x_Rol (
 )
 GO
 CREATE TABLE Seg_Sucursal_x_Usuario (
+    Articulo_Activo_Venta bit NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Usuario_Id int NOT NULL,
@@ -343,6 +345,7 @@ CREATE TABLE Seg_Horario_Detalle (
 )
 GO
 CREATE TABLE Seg_Horario_x_Usuario (
+    Nivel1_id int NULL,
     Horario_Id int NOT NULL,
     Usuario_Id int NOT NULL,
     HxU_Fec_Actualizacion datetime NULL,
@@ -536,6 +539,12 @@ CREATE TABLE LDLIC_Licencia (
 )
 GO
 CREATE TABLE Empresa (
+    Emp_Numero_Acceso_FE int NULL,
+    Emp_Facebook varchar(255) NULL,
+    Emp_Youtube varchar(255) NULL,
+    Emp_Instagram varchar(255) NULL,
+    Emp_Twitter varchar(255) NULL,
+    Emp_Pinterest varchar(255) NULL,
     Emp_Id int NOT NULL PRIMARY KEY,
     Emp_Nombre varchar(100) NULL
 )
@@ -586,6 +595,13 @@ CREATE TABLE Tipo_Sucursal (
 )
 GO
 CREATE TABLE Sucursal (
+    IdSucursal int NULL,
+    IdEmisor int NULL,
+    IdOrigen varchar(255) NULL,
+    NoSucursalOrigen varchar(255) NULL,
+    Descripcion varchar(255) NULL,
+    NoSucursalHacienda int NULL,
+    Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Suc_Nombre varchar(100) NULL,

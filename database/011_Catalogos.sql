@@ -22,6 +22,7 @@ GO
 -- Articulo_Variable and Articulo_Variable_Conjunto without a null check and Insert writes none of
 -- them, so they carry defaults.
 CREATE TABLE Articulo (
+    Suc_Id smallint NULL,
     Articulo_Compuesto bit NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
@@ -259,6 +260,11 @@ CREATE TABLE Dum14 (
 )
 GO
 CREATE TABLE Parametro (
+    Id int NULL,
+    Valor varchar(255) NULL,
+    IdEmisor int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
     Parametro_Nombre varchar(100) NOT NULL,
     Parametro_Valor varchar(max) NULL,

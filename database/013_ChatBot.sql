@@ -2,6 +2,8 @@
 -- (011_Catalogos.sql, which has the columns it reads) to the branch prices below, with the columns
 -- it reads. Other parts read more columns of this table: they add them.
 CREATE TABLE Articulo_x_Sucursal (
+    AxS_Porc_Impuesto float NULL,
+    AxS_Costo_Actual_Dolar float NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Articulo_Id varchar(50) NOT NULL,

@@ -252,11 +252,13 @@ CREATE TABLE FE_Identificacion_Tributaria (
 )
 GO
 CREATE TABLE SubDocumento_Tipo_Consecutivo (
+    SubDoc_Tipo_Destino varchar(255) NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
     SubDoc_Tipo_Es_Sucursal_FE bit NULL
 )
 GO
 CREATE TABLE Receptor (
+    IdEmisor int NULL,
     Id bigint NOT NULL PRIMARY KEY,
     Nombre varchar(200) NULL,
     TipoIdentificacion varchar(10) NULL,

@@ -352,6 +352,7 @@ CREATE TABLE cxc_Cuotas (
 )
 GO
 CREATE TABLE cxc_tramites (
+    numero varchar(255) NULL,
     Saldo float NULL,
     Estado varchar(255) NULL,
     Empresa int NULL,
@@ -445,5 +446,105 @@ CREATE TABLE Monedas (
     Es_Base bit NULL,
     Fecha_Actualizacion datetime NULL,
     Codigo varchar(255) NULL
+)
+GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TCXCRecibo.5.vb:114
+CREATE TABLE Autorizador_Servicio (
+    Autorizador_Parametrizacion_Cadena varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Autorizador_Terminal varchar(255) NULL,
+    Autorizador_Requiere_WebService bit NULL,
+    Autorizador_Agencia varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.5.vb:24
+CREATE TABLE Autorizador_Servicio_x_Cadena (
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Cadena_Id int NULL,
+    AxC_Terminal varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.10.vb:49
+CREATE TABLE Autorizador_X_Tarjeta (
+    Emp_Id smallint NULL,
+    Tarjeta_Id int NULL,
+    Autorizador_id int NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:205 (first seen in 025)
+CREATE TABLE Inv_Guia_Cliente_Encabezado (
+    Guia_Estado varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
+CREATE TABLE Inv_Guia_Transportista_Detalle (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL,
+    Detalle_Guia_Cliente varchar(255) NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
+CREATE TABLE Inv_Guia_Transportista_Encabezado (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL,
+    Guia_Estado varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.4.vb:215
+CREATE TABLE Servicio_Externo (
+    Servicio_Empresa_Servicio_Nombre varchar(255) NULL,
+    Servicio_Pie_Pagina varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Servicio_Moneda varchar(255) NULL,
+    Servicio_Movimiento varchar(255) NULL,
+    Servicio_Articulo_Id int NULL,
+    Servicio_Nombre varchar(255) NULL,
+    Servicio_Codigo_Externo varchar(255) NULL,
+    Servicio_Empresa_Servicio_Id int NULL,
+    Servicio_Impresion_Especial bit NULL,
+    Servicio_Tipo varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.5.vb:177
+CREATE TABLE Servicio_Externo_Llave_Consulta (
+    Servicio_Llave_Nombre varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Servicio_Llave_Id int NULL
+)
+GO
+
+-- TCXCRecibo.4.vb:216
+CREATE TABLE Servicio_Externo_Tipo (
+    Tipo_Nombre varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Tipo_Id int NULL
+)
+GO
+
+-- TCXCMoneda.vb:121
+CREATE TABLE tipo_cambios (
+    Tipo_Cambio float NULL,
+    Fecha datetime NULL,
+    Moneda bigint NULL
 )
 GO

@@ -121,3 +121,138 @@ INSERT INTO Seg_Empresa_x_Usuario (Emp_Id, Usuario_Id) VALUES (17500, 17500)
 GO
 INSERT INTO Seg_Sucursal_x_Usuario (Emp_Id, Suc_Id, Usuario_Id) VALUES (17500, 1, 17500)
 GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TDashboard.vb:46
+CREATE TABLE DSB_Compra (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Compra_Periodo varchar(255) NULL,
+    Compra_Fecha datetime NULL,
+    Suc_Nombre varchar(255) NULL,
+    Suc_Direccion varchar(255) NULL,
+    Tipo_Sucursal_Id int NULL,
+    Tipo_Sucursal_Nombre varchar(255) NULL,
+    Zona_Id int NULL,
+    Zona_Nombre varchar(255) NULL,
+    Nivel1_Nombre varchar(255) NULL,
+    Nivel2_Nombre varchar(255) NULL,
+    Nivel3_Nombre varchar(255) NULL,
+    Compra_Monto float NULL,
+    Compra_Cantidad float NULL,
+    Compra_Fecha_Generacion datetime NULL
+)
+GO
+
+-- WELVAVEX.Dashboard.vb:101
+CREATE TABLE DSB_Ecommerce (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Ecommerce_Periodo varchar(255) NULL,
+    Ecommerce_Fecha datetime NULL,
+    Suc_Nombre varchar(255) NULL,
+    Suc_Direccion varchar(255) NULL,
+    Tipo_Sucursal_Id int NULL,
+    Tipo_Sucursal_Nombre varchar(255) NULL,
+    Zona_Id bigint NULL,
+    Zona_Nombre varchar(255) NULL,
+    Nivel1_Nombre varchar(255) NULL,
+    Nivel2_Nombre varchar(255) NULL,
+    Nivel3_Nombre varchar(255) NULL,
+    Ecommerce_Monto float NULL,
+    Ecommerce_Cantidad float NULL,
+    Ecommerce_Fecha_Generacion datetime NULL
+)
+GO
+
+-- TDashExcedente.vb:52
+CREATE TABLE DSB_Excedente (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Excedente_Periodo varchar(255) NULL,
+    Excedente_Fecha datetime NULL,
+    Suc_Nombre varchar(255) NULL,
+    Suc_Direccion varchar(255) NULL,
+    Tipo_Sucursal_Id int NULL,
+    Tipo_Sucursal_Nombre varchar(255) NULL,
+    Zona_Id int NULL,
+    Zona_Nombre varchar(255) NULL,
+    Nivel1_Nombre varchar(255) NULL,
+    Nivel2_Nombre varchar(255) NULL,
+    Nivel3_Nombre varchar(255) NULL,
+    Excedente_Monto float NULL,
+    Excedente_Cantidad float NULL,
+    Excedente_Fecha_Generacion datetime NULL
+)
+GO
+
+-- TDashboardData.vb:138
+CREATE TABLE DSB_General (
+    General_Fec_Generacion datetime NULL,
+    Emp_Id smallint NULL
+)
+GO
+
+-- TDashInventario.vb:52
+CREATE TABLE DSB_Inventario (
+    Inventario_Fecha_Generacion datetime NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Inventario_Periodo varchar(255) NULL,
+    Inventario_Fecha datetime NULL,
+    Suc_Nombre varchar(255) NULL,
+    Suc_Direccion varchar(255) NULL,
+    Tipo_Sucursal_Id int NULL,
+    Tipo_Sucursal_Nombre varchar(255) NULL,
+    Zona_Id int NULL,
+    Zona_Nombre varchar(255) NULL,
+    Nivel1_Nombre varchar(255) NULL,
+    Nivel2_Nombre varchar(255) NULL,
+    Nivel3_Nombre varchar(255) NULL,
+    Inventario_Monto float NULL,
+    Inventario_Cantidad float NULL
+)
+GO
+
+-- TDashboardData.9.vb:130
+CREATE TABLE DSB_Lealtad (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Lealtad_Periodo varchar(255) NULL,
+    Lealtad_Fecha datetime NULL,
+    Suc_Nombre varchar(255) NULL,
+    Suc_Direccion varchar(255) NULL,
+    Tipo_Sucursal_Id int NULL,
+    Tipo_Sucursal_Nombre varchar(255) NULL,
+    Zona_Id bigint NULL,
+    Zona_Nombre varchar(255) NULL,
+    Nivel1_Nombre varchar(255) NULL,
+    Nivel2_Nombre varchar(255) NULL,
+    Nivel3_Nombre varchar(255) NULL,
+    Lealtad_Monto float NULL,
+    Lealtad_Cantidad float NULL,
+    Lealtad_Venta varchar(255) NULL,
+    Lealtad_Venta_Cantidad float NULL,
+    Lealtad_Fecha_Generacion datetime NULL
+)
+GO
+
+-- WELVAVEX.Dashboard.vb:33
+CREATE TABLE DSB_VentaDiaria (
+    VentaDiaria_Fecha_Generacion datetime NULL,
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL
+)
+GO
+
+-- TDashboardData.2.vb:155
+CREATE TABLE Sucursal_Meta (
+    Meta_Monto float NULL,
+    Porc_Merma float NULL,
+    Meta_Dias_Habiles int NULL,
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Periodo datetime NULL,
+    Monto_Ticket_Promedio float NULL
+)
+GO

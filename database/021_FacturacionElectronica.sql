@@ -3,6 +3,10 @@
 -- answer back to (Ticket_* first, then Factura_*), with the columns 021 selects, updates and
 -- joins on; the rest of these tables belongs to the invoicing part (020).
 CREATE TABLE Ticket_Encabezado (
+    Factura_Apartado_Id int NULL,
+    Factura_Devolucion_Efectivo float NULL,
+    Articulo_id varchar(255) NULL,
+    Detalle_Articulo_Nombre varchar(255) NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -27,6 +31,97 @@ CREATE TABLE Ticket_Encabezado (
 )
 GO
 CREATE TABLE Factura_Encabezado (
+    Factura_Total float NULL,
+    Vendedor_Id int NULL,
+    Factura_Servicio_Externo varchar(255) NULL,
+    Tipo_Id int NULL,
+    Bodega_Id int NULL,
+    Usuario_Id varchar(255) NULL,
+    Factura_Articulos float NULL,
+    Factura_Puntos decimal(18,4) NULL,
+    Factura_Costo float NULL,
+    Factura_Exento float NULL,
+    Factura_Exento_Bruto float NULL,
+    Factura_Gravado float NULL,
+    Factura_Gravado_Bruto float NULL,
+    Factura_Subtotal float NULL,
+    Factura_Descuento float NULL,
+    Factura_Impuesto float NULL,
+    Factura_Gasto float NULL,
+    Factura_Total_Sin_Redondeo float NULL,
+    Factura_FP_Efectivo float NULL,
+    Factura_FP_Tarjeta float NULL,
+    Factura_FP_Cheque float NULL,
+    Operacion_id int NULL,
+    Cierre_Id int NULL,
+    Factura_Numero int NULL,
+    SubDoc_Id int NULL,
+    CF_Tarjeta_Id varchar(255) NULL,
+    PreFactura_id bigint NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Factura_Origen varchar(255) NULL,
+    Factura_Exonera_Porcentaje float NULL,
+    Factura_Numero_CAI int NULL,
+    Factura_Autorizacion_DTE varchar(255) NULL,
+    Cliente_Registro varchar(255) NULL,
+    Cliente_Telefono varchar(255) NULL,
+    Factura_Cliente_Telefono varchar(255) NULL,
+    Factura_Cliente_Direccion varchar(255) NULL,
+    Factura_Cliente_Cedula varchar(255) NULL,
+    Factura_Cliente_Plazo int NULL,
+    Factura_Cliente_Precio float NULL,
+    Factura_Cliente_DUI varchar(255) NULL,
+    Afiliado_Id int NULL,
+    Factura_Afiliado varchar(255) NULL,
+    Factura_Afiliado_CodigoInterno varchar(255) NULL,
+    Factura_Afiliado_Parentesco varchar(255) NULL,
+    Factura_Usuario varchar(255) NULL,
+    Factura_Vendedor varchar(255) NULL,
+    Factura_Descuento_Exento float NULL,
+    Factura_Descuento_Gravado float NULL,
+    Factura_Redondeo float NULL,
+    Factura_Servicios float NULL,
+    Factura_Nota_Encabezado varchar(255) NULL,
+    Factura_Nota_Pie varchar(255) NULL,
+    Factura_Cambio_Efectivo float NULL,
+    Factura_Saldo float NULL,
+    Factura_Porc_Desc_Global float NULL,
+    Factura_AcumMonedero int NULL,
+    Factura_OnLine bit NULL,
+    Factura_FP_Monedero float NULL,
+    Factura_FP_CoPago float NULL,
+    Factura_FP_NotaCredito float NULL,
+    Factura_FP_Cupon float NULL,
+    Factura_FP_Puntos float NULL,
+    Factura_Unidad_Simbolo varchar(255) NULL,
+    Serie_id int NULL,
+    Resolucion_id int NULL,
+    Resolucion_Fecha datetime NULL,
+    Resolucion_Doc_Inicio bigint NULL,
+    Resolucion_Doc_Final bigint NULL,
+    Resolucion_Tipo_Comprobante_FE varchar(255) NULL,
+    Identificacion_Nombre varchar(255) NULL,
+    Identificacion_Direccion varchar(255) NULL,
+    Identificacion_Correo varchar(255) NULL,
+    Factura_Estado int NULL,
+    Resolucion_Fec_Vencimiento datetime NULL,
+    Marca_Comercial_Id int NULL,
+    Factura_Exonera_Registro_Doc varchar(255) NULL,
+    Guid varchar(255) NULL,
+    Factura_Numero_Acceso int NULL,
+    Factura_Porc_Retencion float NULL,
+    Factura_Monto_Retencion float NULL,
+    Factura_Porc_Percepcion float NULL,
+    Factura_Monto_Percepcion float NULL,
+    Nivel1_Id int NULL,
+    Nivel2_Id int NULL,
+    Identificacion_Correo_CC varchar(255) NULL,
+    Actividad_Economica varchar(255) NULL,
+    Factura_Costo_Dolar float NULL,
+    Factura_Costo_Bonificacion float NULL,
+    Factura_FP_Apartado float NULL,
+    Factura_Cedi bit NULL,
+    Articulo_id varchar(255) NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -67,6 +162,23 @@ CREATE TABLE Ticket_Detalle (
 )
 GO
 CREATE TABLE Factura_Detalle (
+    Detalle_Articulo_Nombre varchar(255) NULL,
+    Detalle_Saldo float NULL,
+    Bodega_Id int NULL,
+    Detalle_Total float NULL,
+    Detalle_Fecha datetime NULL,
+    Detalle_Costo_Unitario float NULL,
+    Detalle_Descuento_Porc float NULL,
+    Detalle_Gasto_Monto float NULL,
+    Detalle_Puntaje float NULL,
+    Detalle_Regalo bit NULL,
+    Detalle_Costo_Unitario_Dolar float NULL,
+    Detalle_Tipo_Cambio float NULL,
+    Detalle_Porc_Precio_Sug float NULL,
+    Detalle_Factor_Unidades float NULL,
+    Detalle_Tiene_Serie bit NULL,
+    Detalle_AcumMonedero int NULL,
+    Detalle_PorcMonedero int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -83,6 +195,8 @@ CREATE TABLE Factura_Detalle (
 )
 GO
 CREATE TABLE Ticket_Detalle_Impuestos (
+    Impuesto_Cant float NULL,
+    Impuesto_Precio float NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -98,6 +212,8 @@ CREATE TABLE Ticket_Detalle_Impuestos (
 )
 GO
 CREATE TABLE Factura_Detalle_Impuestos (
+    Impuesto_Cant float NULL,
+    Impuesto_Precio float NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -133,6 +249,7 @@ CREATE TABLE Ticket_Detalle_Servicio (
 )
 GO
 CREATE TABLE Factura_Detalle_Servicio (
+    Detalle_Saldo float NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -146,6 +263,8 @@ CREATE TABLE Factura_Detalle_Servicio (
 )
 GO
 CREATE TABLE Ticket_Forma_Pago (
+    Factura_Id int NULL,
+    Pago_Anulado int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -157,6 +276,24 @@ CREATE TABLE Ticket_Forma_Pago (
 )
 GO
 CREATE TABLE Factura_Forma_Pago (
+    Ticket_Id bigint NULL,
+    Pago_Fecha datetime NULL,
+    Pago_Numero int NULL,
+    Pago_Descripcion varchar(255) NULL,
+    Pago_Aprovacion varchar(255) NULL,
+    Moneda_Id int NULL,
+    Banco_Id int NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Tarjeta_id int NULL,
+    Pago_Total float NULL,
+    Autorizador_Id int NULL,
+    Tarjeta_Impuesto float NULL,
+    Pago_Anulado int NULL,
+    Pago_Total_Moneda float NULL,
+    Pago_Total_Tipo_Cambio float NULL,
+    Pago_Suc_Ref int NULL,
+    Pago_Caj_Ref int NULL,
+    Pago_Fac_Ref int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -170,6 +307,19 @@ GO
 -- A return (Devolucion_Id) and the document it returns (TipoDoc_Factura, Suc_Factura,
 -- Caja_Factura, Factura_Id).
 CREATE TABLE Factura_Devolucion (
+    Factura_Numero int NULL,
+    Serie_id_Factura varchar(255) NULL,
+    Factura_Folio_Electronico varchar(255) NULL,
+    Factura_SubDoc_Tipo_Consecutivo int NULL,
+    SubDoc_id int NULL,
+    Devolucion_Numero int NULL,
+    Serie_id int NULL,
+    Resolucion_id int NULL,
+    SubDoc_id_Factura varchar(255) NULL,
+    Resolucion_id_Factura varchar(255) NULL,
+    Cierre_Id int NULL,
+    Operacion_Id int NULL,
+    Factura_Identificador_FE varchar(255) NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -186,6 +336,8 @@ GO
 -- TDespacho.Insertar_Cola_FE), so the key is generated; TFacturaElectronica.Procesa_Cola_Contingencia
 -- works it oldest first and moves each sent row to the history.
 CREATE TABLE FE_Cola_Contingencia (
+    Factura_Numero_Acceso int NULL,
+    Factura_Identificador_FE varchar(255) NULL,
     Cola_Id bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
@@ -234,4 +386,125 @@ GO
 ALTER TABLE Ticket_Encabezado ADD Factura_Clase int NULL
 GO
 ALTER TABLE Factura_Encabezado ADD Factura_Clase int NULL
+GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TBarrio_FE.vb:110
+CREATE TABLE Barrio (
+    IdProvincia int NULL,
+    IdCanton int NULL,
+    IdDistrito int NULL,
+    IdBarrio int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TCanton_FE.vb:103
+CREATE TABLE Canton (
+    IdProvincia int NULL,
+    IdCanton int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TDistrito_FE.vb:117
+CREATE TABLE Distrito (
+    IdProvincia int NULL,
+    IdCanton int NULL,
+    IdDistrito int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TEmisor_FE.vb:109
+CREATE TABLE Emisor (
+    IdEmisor bigint NULL,
+    NumIdentificacion bigint NULL,
+    TipoIdentificacion varchar(255) NULL,
+    NombreComercial varchar(255) NULL,
+    NumeroAreaTel int NULL,
+    NumeroTel int NULL,
+    NumeroAreaFax int NULL,
+    NumeroFax int NULL,
+    CorreoElectronico varchar(255) NULL,
+    IdProvincia varchar(255) NULL,
+    IdCanton varchar(255) NULL,
+    IdDistrito varchar(255) NULL,
+    IdBarrio varchar(255) NULL,
+    OtrasSenas varchar(255) NULL,
+    Nombre varchar(255) NULL,
+    NombreCertificado varchar(255) NULL,
+    PinCertificado varchar(255) NULL,
+    IndActivo int NULL,
+    UsuarioATV varchar(255) NULL,
+    ClaveATV varchar(255) NULL,
+    Logo varchar(255) NULL,
+    Pais varchar(255) NULL,
+    PaginaWeb varchar(255) NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TFactura_FE.vb:128
+CREATE TABLE Factura (
+    idFactura bigint NULL,
+    IdEmisor int NULL,
+    IdReceptor varchar(255) NULL,
+    NumConsecutivo varchar(255) NULL,
+    NumDocumento varchar(255) NULL,
+    FechaRegistro datetime NULL,
+    EstadoHacienda varchar(255) NULL,
+    TotalComprobante decimal(18,4) NULL,
+    TipoDocumento bigint NULL,
+    Estado int NULL,
+    XMLMensajeHacienda varchar(255) NULL,
+    IndError int NULL
+)
+GO
+
+-- TFactura.49.vb:115
+CREATE TABLE Factura_Electronica (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Caja_Id smallint NULL,
+    TipoDoc_Id smallint NULL,
+    SubDoc_Id int NULL,
+    Factura_Id int NULL,
+    Factura_Identificador_FE varchar(255) NULL,
+    Factura_Peticion_Infile varchar(255) NULL,
+    Factura_Respuesta_Infile varchar(255) NULL,
+    Factura_XML_Respuesta varchar(255) NULL,
+    Factura_Fecha datetime NULL,
+    Factura_Error varchar(255) NULL,
+    Factura_FE_Exitosa bit NULL
+)
+GO
+
+-- TOrigen_FE.vb:45
+CREATE TABLE Origen (
+    IdOrigen varchar(255) NULL,
+    Descripcion varchar(255) NULL
+)
+GO
+
+-- Provincia_FE.vb:226
+CREATE TABLE Provincia (
+    IdProvincia int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL
+)
+GO
+
+-- Tipo_Identificacion_FE.vb:124
+CREATE TABLE Tipo_Identificacion (
+    TipoIdentificacion varchar(255) NULL,
+    Descripcion varchar(255) NULL,
+    Tipo_Formato_id int NULL,
+    Tipo_Formato_Dato varchar(255) NULL,
+    Tipo_Formato_Extranjero bit NULL,
+    Fec_Actualizacion datetime NULL
+)
 GO

@@ -38,3 +38,19 @@ CREATE TABLE Sucursal_DashBoard_Detalle (
     Detalle_Fecha datetime NULL
 )
 GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TSucursalDashBoard.vb:24
+CREATE TABLE Sucursal_DashBoard (
+    DashBoard_Id int NULL,
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    DashBoard_Proceso varchar(255) NULL,
+    DashBoard_Estado varchar(255) NULL,
+    DashBoard_Cantidad float NULL,
+    DashBoard_Mensaje varchar(255) NULL,
+    DashBoard_Fec_Actualizacion datetime NULL,
+    Modulo_Id int NULL,
+    Menu_Id int NULL
+)
+GO

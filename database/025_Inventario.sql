@@ -52,6 +52,9 @@ GO
 -- Inv_Cola_Comprometido: the committed-stock queue TColaComprometido.Insert (and the invoicing,
 -- express and CEDI parts) write to: one signed quantity of an article per source document.
 CREATE TABLE Inv_Cola_Comprometido (
+    Detalle_Pedido varchar(255) NULL,
+    Orden_Id int NULL,
+    CC_Id int NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Bodega_Id int NOT NULL,

@@ -10,3 +10,47 @@ CREATE TABLE Monedero_Tarjeta_X_Laboratorio (
     PRIMARY KEY (Emp_Id, MonederoTarj_Id, Laboratorio_Id)
 )
 GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TLealtad.vb:405 (first seen in 015)
+CREATE TABLE Exp_Orden_Pago_Par (
+    Pago_Orden_Id_Interfaz varchar(255) NULL,
+    Emp_Id smallint NULL,
+    CC_Id int NULL,
+    Suc_Id smallint NULL,
+    Orden_Id int NULL,
+    Tipo_Id int NULL,
+    Pago_Total float NULL
+)
+GO
+
+-- TNivel4_PL.vb:100 (first seen in 011)
+CREATE TABLE Nivel4 (
+    Emp_id int NULL,
+    Nivel1_id int NULL,
+    Nivel2_id int NULL,
+    Nivel3_id int NULL,
+    Nivel4_id int NULL,
+    Nivel4_Nombre varchar(255) NULL,
+    Nivel4_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TSocioFrecuenteFavoritos.vb:119
+CREATE TABLE Socio_Frecuente_Favorito (
+    Emp_Id int NULL,
+    Socio_Id int NULL,
+    Servicio_Id int NULL,
+    Favorito_Referencia varchar(255) NULL,
+    Favorito_Mes int NULL,
+    Favorito_Dia int NULL,
+    Favorito_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TUbicacion_PL.vb:302
+CREATE TABLE Ubicacion (
+    Ubicacion_Id int NULL,
+    Ubicacion_Nombre varchar(255) NULL
+)
+GO

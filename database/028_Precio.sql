@@ -129,7 +129,96 @@ CREATE TABLE Precio_Politica_X_Zona (
 GO
 -- Only TPrecioPolitica.Remove names this table (by Emp_Id and Politica_Id).
 CREATE TABLE Precio_Politica_x_Costo (
+    Costo_Inicial float NULL,
+    Costo_Final float NULL,
+    Politica_Costo_Monto_Aplicar float NULL,
     Emp_Id int NOT NULL,
     Politica_Id int NOT NULL
+)
+GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TPrecioArticuloExcedenCosto.vb:100
+CREATE TABLE Precio_Articulo_Exceden_Costo (
+    Emp_Id int NULL,
+    Articulo_Importacion_id bigint NULL,
+    Articulo_Id varchar(255) NULL,
+    Prov_Id bigint NULL,
+    Art_Exc_Costo_Neto decimal(18,4) NULL,
+    Art_Exc_Costo_Neto_Actual decimal(18,4) NULL,
+    Art_Exc_Costo_Bruto decimal(18,4) NULL,
+    Art_Exc_Costo_Bruto_Actual decimal(18,4) NULL,
+    Art_Exc_Precio_Maximo decimal(18,4) NULL,
+    Art_Exc_Precio_Maximo_Actual decimal(18,4) NULL,
+    Art_Exc_Estado varchar(255) NULL,
+    Art_Exc_Fecha_Actualizacion datetime NULL
+)
+GO
+
+-- TPrecioArticuloXProveedor.vb:19
+CREATE TABLE Precio_Articulo_X_Proveedor (
+    Emp_Id smallint NULL,
+    Articulo_Id varchar(255) NULL,
+    Prov_Id bigint NULL
+)
+GO
+
+-- TPrecioParametro.vb:118
+CREATE TABLE Precio_Parametro (
+    Emp_Id smallint NULL,
+    Parametro_Porcentaje_Minimo_Costo decimal(18,4) NULL,
+    Parametro_Porcentaje_Maximo_Costo decimal(18,4) NULL,
+    Parametro_Porcentaje_Revision_Precio decimal(18,4) NULL,
+    Parametro_Fecha_Actualizacion datetime NULL,
+    Politica_Id bigint NULL
+)
+GO
+
+-- TPrecioParametroCosto.vb:123
+CREATE TABLE Precio_Parametro_Costo (
+    Emp_Id int NULL,
+    DefDesc_Id bigint NULL,
+    Parametro_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TPrecioParametroProveedor.vb:107
+CREATE TABLE Precio_Parametro_Proveedor (
+    Emp_Id int NULL,
+    Prov_Id bigint NULL,
+    Parametro_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TPrecioTipoArticuloXProveedorOrden.vb:100
+CREATE TABLE Precio_Tipo_Articulo_X_Proveedor_Orden (
+    Articulo_Proveedor_Orden int NULL,
+    Emp_Id int NULL,
+    Tipo_Articulo_Id int NULL,
+    Prov_Id int NULL,
+    Articulo_Proveedor_Fecha_Modificacion datetime NULL
+)
+GO
+
+-- TPrecioTipoFormula.vb:131
+CREATE TABLE Precio_Tipo_Formula (
+    Emp_Id int NULL,
+    Precio_Tipo_Formula_Id int NULL,
+    Precio_Tipo_Formula_Nombre varchar(255) NULL,
+    Precio_Tipo_Formula_PrecioOrigen bit NULL,
+    Precio_Tipo_Formula_PrecioDestino bit NULL,
+    Precio_Tipo_Formula_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TTipoRedondeo.vb:110
+CREATE TABLE Tipo_Redondeo (
+    Emp_Id int NULL,
+    Tipo_Redondeo_id int NULL,
+    Tipo_Redondeo_Nombre varchar(255) NULL,
+    Tipo_Redondeo_Escala_Inicial decimal(18,4) NULL,
+    Tipo_Redondeo_Escala_Final decimal(18,4) NULL,
+    Tipo_Redondeo_Tipo varchar(255) NULL,
+    Tipo_Redondeo_Fec_Actualizacion datetime NULL
 )
 GO
