@@ -121,6 +121,14 @@ CREATE TABLE Articulo_x_Proveedor_Agencia (
     Prov_Id int NOT NULL,
     Agencia_Id int NOT NULL,
     AxPA_Costo float NULL,
+    AxPA_Parte varchar(50) NULL,
+    AxPA_Bonificacion_Monto float NULL,
+    AxPA_Impuesto_Especifico float NULL,
+    AxPA_Monto_Estiba float NULL,
+    AxPA_Desc_Financiero float NULL,
+    AxPA_Desc_Comercial float NULL,
+    AxPA_Factor_Empaque float NULL,
+    AxPA_Disponible bit NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id)
 )
 GO
@@ -145,5 +153,189 @@ CREATE TABLE Articulo_Prov_Agencia_Descuento (
     Detalle_Porcentaje float NULL,
     Detalle_Fecha_Inicial varchar(8) NULL,
     Detalle_Fecha_Final varchar(8) NULL
+)
+GO
+-- Tables first read by 008 (suggestion, purchase centre, negotiation, catalogues it joins).
+-- Articulo_Bonificacion: first read at TSugeridoDetalle.vb.
+CREATE TABLE Articulo_Bonificacion (
+    Bonificacion_Cantidad float NULL,
+    Bonificacion_Bonificacion float NULL,
+    emp_id int NULL,
+    Prov_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Bonificacion_Fec_Actualizacion datetime NULL,
+    Articulo_Nombre varchar(200) NULL
+)
+GO
+-- Articulo_Prov_Descuento: first read at TSugerido.4.vb.
+CREATE TABLE Articulo_Prov_Descuento (
+    DefDesc_Id int NULL,
+    Detalle_Porcentaje float NULL,
+    Emp_Id int NULL,
+    Prov_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Detalle_Fecha_Inicial datetime NULL,
+    Detalle_Fecha_Final datetime NULL,
+    Detalle_Fec_Actualizacion datetime NULL
+)
+GO
+-- Boleta_CEDI_Encabezado: first read at TSugerido.2.vb.
+CREATE TABLE Boleta_CEDI_Encabezado (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Pedido_Id int NULL,
+    SubPedido_Id int NULL,
+    Consecutivo int NULL,
+    Bodega_Id int NULL,
+    Boleta_Id int NULL,
+    Cedi_Id int NULL,
+    Guia_Id int NULL,
+    Boleta_Usuario_Crea int NULL,
+    Boleta_Fecha_Crea datetime NULL,
+    Boleta_Usuario_Aplica int NULL,
+    Boleta_Fecha_Aplica datetime NULL,
+    Boleta_Costo_Bruto float NULL,
+    Boleta_Descuento float NULL,
+    Boleta_Impuesto float NULL,
+    Boleta_Costo_Neto float NULL,
+    Boleta_Estado varchar(200) NULL,
+    Prov_distribuye bit NULL,
+    Boleta_Cedi_Observacion varchar(200) NULL,
+    Boleta_Fecha_Recibe_Prov datetime NULL,
+    Boleta_Costo_Neto_Dolar float NULL
+)
+GO
+-- Casa: first read at TSugeridoDetalle.vb.
+CREATE TABLE Casa (
+    Casa_Nombre varchar(200) NULL,
+    Emp_Id int NULL,
+    Casa_Id int NULL,
+    Categoria_Id int NULL,
+    Prov_Id int NULL,
+    Suc_Id int NULL
+)
+GO
+-- Categoria_Articulo: first read at TSugerido.3.vb.
+CREATE TABLE Categoria_Articulo (
+    Categoria_Id int NULL,
+    Emp_Id int NULL,
+    Categoria_Nombre varchar(200) NULL,
+    Articulo_Id varchar(50) NULL,
+    Categoria_Fec_Actualizacion datetime NULL,
+    Categoria_Etiqueta_Titulo varchar(200) NULL,
+    Categoria_Meta_Descripcion varchar(200) NULL,
+    Categoria_Imagen_Menu varchar(200) NULL,
+    Categoria_Imagen_Header varchar(200) NULL
+)
+GO
+-- centrocompras_detalle: first read at TSugerido.3.vb.
+CREATE TABLE centrocompras_detalle (
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Suc_Id int NULL,
+    CC_Fec_Actualizacion datetime NULL
+)
+GO
+-- CentroCompras_Encabezado: first read at TSugerido.4.vb.
+CREATE TABLE CentroCompras_Encabezado (
+    Sugerido_ID int NULL,
+    Emp_ID int NULL,
+    Cc_Id int NULL,
+    CC_Nombre varchar(200) NULL,
+    CC_Activo bit NULL,
+    CC_Suc_Destino_Excesos int NULL,
+    CC_Fec_Actualizacion datetime NULL
+)
+GO
+-- EsquemaEmail: first read at TSugerido.8.vb.
+CREATE TABLE EsquemaEmail (
+    Email_Seccion varchar(200) NULL,
+    Email_Html varchar(200) NULL,
+    Email_Etiquetas varchar(200) NULL,
+    Email_Tipo varchar(200) NULL,
+    Email_Posicion varchar(200) NULL,
+    Email_Parametros varchar(200) NULL
+)
+GO
+-- Impuesto_Articulo: first read at TSugerido.6.vb.
+CREATE TABLE Impuesto_Articulo (
+    Emp_id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Impuesto_id int NULL,
+    Consecutivo int NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Impuesto_Porcentaje float NULL,
+    AxC_Activo bit NULL,
+    Bodega_Id int NULL,
+    Suc_Id int NULL
+)
+GO
+-- Impuesto_Sucursal: first read at TSugerido.6.vb.
+CREATE TABLE Impuesto_Sucursal (
+    Emp_id int NULL,
+    Impuesto_id int NULL,
+    Suc_Id int NULL,
+    Impuesto_Aplica_Venta bit NULL,
+    Impuesto_Porcentaje float NULL,
+    Impuesto_Aplica_Compra bit NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Articulo_Codigo_Principal varchar(200) NULL,
+    Articulo_Decimales varchar(200) NULL,
+    Articulo_Id int NULL,
+    Articulo_Nombre varchar(200) NULL,
+    Sugerido_Id int NULL
+)
+GO
+-- Inv_Cola_SugeridoDistribuido: first read at TSugerido.4.vb.
+CREATE TABLE Inv_Cola_SugeridoDistribuido (
+    Emp_Id int NULL,
+    CEDI_Id int NULL,
+    Bodega_Id int NULL,
+    Boleta_Id int NULL
+)
+GO
+-- SubCategoria_Articulo: first read at TSugerido.3.vb.
+CREATE TABLE SubCategoria_Articulo (
+    SubCategoria_Id int NULL,
+    Emp_Id int NULL,
+    Categoria_Id int NULL,
+    SubCategoria_Nombre varchar(200) NULL,
+    SubCategoria_Fec_Actualizacion datetime NULL,
+    SubCategoria_Etiqueta_Titulo varchar(200) NULL,
+    SubCategoria_Meta_Descripcion varchar(200) NULL,
+    SubCategoria_Imagen_Menu varchar(200) NULL,
+    SubCategoria_Imagen_Header varchar(200) NULL,
+    Consecutivo int NULL
+)
+GO
+-- Sugerido_Monitor_Distribucion: first read at TSugerido.2.vb.
+CREATE TABLE Sugerido_Monitor_Distribucion (
+    Bodega_Id int NULL,
+    Boleta_Id int NULL,
+    Dist_id bigint NULL,
+    Sugerido_Id int NULL,
+    Emp_Id int NULL,
+    CEDI_Id int NULL,
+    Orden_Id int NULL,
+    Suc_Id int NULL,
+    Estado varchar(200) NULL,
+    Boleta_id_Suc_Entrada int NULL,
+    Fecha_Recepcion datetime NULL,
+    Pedido_Id int NULL,
+    Bodega_Id_Suc_Entrada int NULL
+)
+GO
+-- Sugerido_Negociacion_Proveedor: first read at TSugeridoNegociacionProveedor.vb.
+CREATE TABLE Sugerido_Negociacion_Proveedor (
+    Emp_ID int NULL,
+    Sugerido_ID int NULL,
+    Prov_ID int NULL,
+    Prov_distribuye bit NULL,
+    Sugerido_Cedi int NULL,
+    Sugerido_Fecha_Entrada_Estimada datetime NULL,
+    Sugerido_Descuento_Financiero float NULL,
+    Sugerido_Dias_Descuento_Financiero int NULL
 )
 GO

@@ -19,6 +19,10 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Margen5 float NULL,
     AxS_Margen6 float NULL,
     AxS_Activo_Venta bit NULL,
+    AxS_Ultimo_Costo float NULL,
+    AxS_Ultimo_Costo_Dolar float NULL,
+    AxS_Costo_Actual_Dolar float NULL,
+    AxS_Precio_Fijo bit NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
 )
 GO

@@ -215,6 +215,8 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Promedio_Estacion decimal(18,4) NULL,
     AxB_Activo bit NULL,
     AxB_Fec_Actualizacion datetime NULL,
+    AxB_Fec_Ult_Compra datetime NULL,
+    AxB_Cant_Ult_Compra float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO

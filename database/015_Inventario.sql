@@ -121,6 +121,8 @@ CREATE TABLE Boleta_Local_Encabezado (
     Boleta_Impuesto float NULL, Boleta_Gasto float NULL, Boleta_Total float NULL, Boleta_Bonificacion_Monto float NULL,
     Boleta_Estado varchar(10) NULL, Boleta_Fecha_Aplica datetime NULL, Boleta_Usuario_Aplica int NULL, Boleta_Fecha_Calculo datetime NULL,
     Boleta_Usuario_Calculo int NULL, Boleta_Subtotal_Dolar float NULL, Prov_Distribuye bit NULL,
+    Boleta_Gasto_Externo float NULL,
+    Boleta_Gasto_Externo_Prorrateo bit NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id)
 )
 GO
@@ -129,7 +131,9 @@ CREATE TABLE Boleta_Local_Encabezado_Hist (
     Agencia_Id int NULL, Usuario_Id int NULL, Boleta_Fecha datetime NULL, Boleta_Subtotal float NULL, Boleta_Descuento float NULL,
     Boleta_Impuesto float NULL, Boleta_Gasto float NULL, Boleta_Total float NULL, Boleta_Bonificacion_Monto float NULL,
     Boleta_Estado varchar(10) NULL, Boleta_Fecha_Aplica datetime NULL, Boleta_Usuario_Aplica int NULL, Boleta_Fecha_Calculo datetime NULL,
-    Boleta_Usuario_Calculo int NULL, Boleta_Subtotal_Dolar float NULL, Prov_Distribuye bit NULL
+    Boleta_Usuario_Calculo int NULL, Boleta_Subtotal_Dolar float NULL, Prov_Distribuye bit NULL,
+    Boleta_Gasto_Externo float NULL,
+    Boleta_Gasto_Externo_Prorrateo bit NULL
 )
 GO
 -- Proveedor: the suppliers (011 TProveedor); purchase orders join it for the supplier's name.
@@ -154,6 +158,10 @@ CREATE TABLE Orden_Local_Encabezado (
     Orden_Fecha_Crea datetime NULL, Orden_Usuario_Crea int NULL, Orden_Fecha_Aplica datetime NULL, Orden_Usuario_Aplica int NULL,
     Orden_Fecha_Anula datetime NULL, Orden_Usuario_Anula int NULL, Prov_distribuye bit NULL, Orden_Fecha_Entrada_Estimada datetime NULL,
     Orden_Descuento_Financiero float NULL, Orden_Dias_Descuento_Financiero int NULL, Orden_Contador int NULL,
+    Orden_Costo_Neto_Dolar float NULL,
+    Orden_Estado_Interfaz varchar(10) NULL,
+    Orden_Compra_Dirigida_Id int NULL,
+    Pedido_Id int NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)
 )
 GO
@@ -176,6 +184,7 @@ CREATE TABLE Orden_Exterior_Encabezado (
     Orden_Usuario_Aplica int NULL, Orden_Fecha_Anula datetime NULL, Orden_Usuario_Anula int NULL, Orden_Consignacion bit NULL,
     Orden_Fecha_Fiscal datetime NULL, Orden_Usuario_Fiscal int NULL, Orden_Costo_Neto_Dolar float NULL, Orden_Cubicaje_Total float NULL,
     Orden_Cubicaje_Unidad varchar(10) NULL,
+    Orden_Tiene_Entrada bit NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)
 )
 GO
