@@ -249,10 +249,10 @@ CREATE TABLE CentroCompras_Encabezado (
 GO
 -- EsquemaEmail: first read at TSugerido.8.vb.
 CREATE TABLE EsquemaEmail (
-    Email_Seccion varchar(200) NULL,
+    Email_Seccion int NULL,
     Email_Html varchar(200) NULL,
     Email_Etiquetas varchar(200) NULL,
-    Email_Tipo varchar(200) NULL,
+    Email_Tipo int NULL,
     Email_Posicion varchar(200) NULL,
     Email_Parametros varchar(200) NULL
 )

@@ -235,6 +235,7 @@ CREATE TABLE Articulo_Info (
     Articulo_Precio_Maximo decimal(18,4) NULL,
     Articulo_Precio_Maximo_Publico decimal(18,4) NULL,
     Articulo_Venta_Ecommerce bit NULL,
+    Articulo_Distribucion_CEDI bit NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO

@@ -42,6 +42,8 @@ CREATE TABLE Inv_Despacho_Encabezado (
     Desp_Estado_Despacho varchar(2) NULL,
     Desp_Usuario_Conteo int NULL,
     Desp_Fecha_Fin_Preparado datetime NULL,
+    Desp_Peso float NULL,
+    Desp_Volumen float NULL,
     PRIMARY KEY (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id)
 )
 GO
@@ -115,6 +117,10 @@ CREATE TABLE INV_Conteo_Entrada_Encabezado (
     Conteo_Documento bigint NULL,
     Conteo_Estado varchar(2) NULL,
     Documento_Aplica_Conteo int NULL,
+    Conteo_Fecha datetime NULL,
+    Conteo_Usuario_Crea int NULL,
+    Conteo_Fecha_Aplica datetime NULL,
+    Conteo_Usuario_Aplica int NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Conteo_Id)
 )
 GO

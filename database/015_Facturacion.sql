@@ -103,6 +103,7 @@ CREATE TABLE Factura_Detalle_Pendiente_Entrega (
     Detalle_Cantidad float NULL,
     Detalle_Entregado float NULL,
     Detalle_Domicilio bit NULL,
+    Detalle_Auditada int NULL,
     PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
 )
 GO

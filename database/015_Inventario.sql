@@ -43,6 +43,10 @@ CREATE TABLE Calculo_Factura (
     Factura_moneda_id int NULL, Factura_proveedor_id int NULL, Factura_tipo int NULL, Factura_cxp bit NULL,
     Factura_subtotal_gravado float NULL, Factura_subtotal_exento float NULL, Factura_desc_gravado float NULL, Factura_desc_exento float NULL,
     Factura_impuesto float NULL, Factura_total float NULL, Factura_fecha datetime NULL,
+    Detalle_Id int NULL,
+    Moneda_id int NULL,
+    Prov_id int NULL,
+    Factura_tipo_id int NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Calculo_Id, Factura_Id)
 )
 GO

@@ -141,7 +141,7 @@ CREATE TABLE Articulo_Composicion (
     Articulo_Activo bit NULL,
     Articulo_Aplica_Lote varchar(200) NULL,
     Articulo_Codigo_Principal varchar(200) NULL,
-    Articulo_Compuesto varchar(200) NULL,
+    Articulo_Compuesto bit NULL,
     Articulo_Decimales varchar(200) NULL,
     Articulo_DevuelveProveedor varchar(200) NULL,
     Articulo_Dias_Vence varchar(200) NULL,
@@ -167,7 +167,7 @@ CREATE TABLE Articulo_Lote (
     Id_Lote int NULL,
     Bodega_Id int NULL,
     Boleta_Id int NULL,
-    Detalle_Existente varchar(200) NULL,
+    Detalle_Existente bit NULL,
     Lote_Cantidad float NULL,
     Suc_Id int NULL,
     Usuario_Id int NULL
@@ -192,7 +192,8 @@ CREATE TABLE Articulo_x_Bodega_x_Lote (
     Conteo_Id int NULL,
     Conteo_Tipo float NULL,
     Lote_Cantidad float NULL,
-    Lote_Fecha_Vencimiento datetime NULL
+    Lote_Fecha_Vencimiento datetime NULL,
+    Lote_Existencia float NULL
 )
 GO
 -- Boleta_CEDI_Detalle: first read at TBoletaCedi.vb.
@@ -242,7 +243,7 @@ CREATE TABLE Boleta_Cedi_Detalle_Lote (
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Usuario_Id int NULL,
     Fecha_Actualizacion datetime NULL,
@@ -259,7 +260,7 @@ CREATE TABLE Boleta_Cedi_Detalle_Lote_Hist (
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
     Lote_Fecha_Vencimiento datetime NULL,
-    Lote_Vence varchar(200) NULL
+    Lote_Vence int NULL
 )
 GO
 -- Boleta_CEDI_Encabezado_Hist: first read at TBoletaCedi.vb.
@@ -358,7 +359,7 @@ CREATE TABLE Boleta_Exterior_Detalle_Lote (
     Usuario_Id int NULL,
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Cantidad float NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Usuario_Id_Autoriza int NULL,
@@ -368,7 +369,7 @@ GO
 -- Boleta_Exterior_Detalle_Lote_Hist: first read at TBoletaExterior.7.vb.
 CREATE TABLE Boleta_Exterior_Detalle_Lote_Hist (
     Lote_Numero varchar(200) NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Emp_Id int NULL,
     Suc_Id int NULL,
@@ -556,7 +557,7 @@ CREATE TABLE Boleta_Local_Detalle_Lote (
     Usuario_Id int NULL,
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Cantidad float NULL,
     Lote_Cantidad_Diferencia int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
@@ -574,8 +575,8 @@ CREATE TABLE Boleta_Local_Detalle_Lote_Hist (
     Lote_Cantidad float NULL,
     Lote_Cantidad_Diferencia float NULL,
     Lote_Fecha_Vencimiento datetime NULL,
-    Lote_Vence varchar(200) NULL,
-    Detalle_Existente varchar(200) NULL,
+    Lote_Vence int NULL,
+    Detalle_Existente bit NULL,
     Boleta_Id int NULL,
     Fecha_Actualizacion datetime NULL
 )
@@ -1607,7 +1608,7 @@ GO
 CREATE TABLE Inv_Cola_Picking (
     Caja_id int NULL,
     Cola_TipoDoc int NULL,
-    Cola_Origen int NULL,
+    Cola_Origen varchar(50) NULL,
     Cliente_id bigint NULL,
     Pedido_Id bigint NULL,
     Emp_Id int NULL,
@@ -1627,7 +1628,7 @@ CREATE TABLE Inv_Cola_Picking_Impresor (
     Suc_Id int NULL,
     Caja_id int NULL,
     Cola_TipoDoc int NULL,
-    Cola_Origen int NULL,
+    Cola_Origen varchar(50) NULL,
     Pedido_Id bigint NULL,
     SubPedido_id bigint NULL,
     Impresor_id int NULL,
@@ -1723,7 +1724,7 @@ CREATE TABLE INV_Conteo_Detalle (
     Detalle_Desc_Porc_Venta money NULL,
     Detalle_Equivalencia varchar(200) NULL,
     Tipo_Presentacion_Id int NULL,
-    Conteo_Estado float NULL
+    Conteo_Estado varchar(50) NULL
 )
 GO
 -- INV_Conteo_Detalle_Lote: first read at TConteoProducto.20.vb.
@@ -1736,7 +1737,7 @@ CREATE TABLE INV_Conteo_Detalle_Lote (
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Usuario_Id int NULL,
     Fecha_Actualizacion datetime NULL
@@ -1793,7 +1794,7 @@ CREATE TABLE INV_Conteo_Entrada_Detalle_lote (
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Emp_Id int NULL,
     Suc_Id int NULL,
@@ -1922,12 +1923,12 @@ CREATE TABLE Inv_Entrada_Diferencia (
     Factura_Cantidad float NULL,
     Boleta_Cantidad float NULL,
     Boleta_Costo_Neto float NULL,
-    Detalle_Nota varchar(200) NULL,
+    Detalle_Nota float NULL,
     Boleta_Scaneo float NULL,
-    Detalle_Faltante varchar(200) NULL,
-    Detalle_Devolucion varchar(200) NULL,
+    Detalle_Faltante float NULL,
+    Detalle_Devolucion float NULL,
     Detalle_Dif_Costo float NULL,
-    Tipo_Id int NULL,
+    Tipo_Id varchar(10) NULL,
     Factura_Numero bigint NULL,
     Agencia_Id int NULL,
     Boleta_Bonificacion float NULL,
@@ -1976,7 +1977,7 @@ CREATE TABLE Inv_Etiqueta_Format_Detalle (
     Size varchar(200) NULL,
     Align varchar(200) NULL,
     Incremento int NULL,
-    Ignorar varchar(200) NULL,
+    Ignorar int NULL,
     Formato varchar(200) NULL,
     Detalle int NULL,
     Imprimir_Contenido varchar(200) NULL,
@@ -2010,7 +2011,7 @@ CREATE TABLE Inv_Guia_Cliente_Detalle (
     TipoDoc_Id int NULL,
     Caja_Id int NULL,
     Factura_Id bigint NULL,
-    Detalle_Cobro varchar(200) NULL,
+    Detalle_Cobro int NULL,
     Detalle_Id int NULL,
     Detalle_Monto float NULL,
     Detalle_Despacho varchar(200) NULL,
@@ -2054,7 +2055,7 @@ CREATE TABLE Inv_Guia_Transportista_Detalle (
     Emp_Id int NULL,
     Suc_Id int NULL,
     Guia_Id bigint NULL,
-    Detalle_Guia_Cliente varchar(200) NULL,
+    Detalle_Guia_Cliente bigint NULL,
     Detalle_Id int NULL,
     Detalle_Bulto_General float NULL,
     Detalle_Bulto_Fragil float NULL,
@@ -2105,7 +2106,7 @@ CREATE TABLE inv_hablador_format_detalle (
     Size varchar(200) NULL,
     Align varchar(200) NULL,
     Incremento int NULL,
-    Ignorar varchar(200) NULL,
+    Ignorar int NULL,
     Formato varchar(200) NULL,
     Detalle int NULL,
     Imprimir_Contenido varchar(200) NULL,
@@ -2217,7 +2218,7 @@ CREATE TABLE Inv_Reclamo (
     Emp_Id int NULL,
     No_Reclamo varchar(200) NULL,
     Detalle_Id int NULL,
-    Fecha varchar(200) NULL,
+    Fecha datetime NULL,
     Usuario_Crea varchar(200) NULL,
     Estado varchar(200) NULL,
     Suc_Id_Origen int NULL,
@@ -2282,7 +2283,7 @@ CREATE TABLE INV_SubConteo_Detalle_Lote (
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL,
     Usuario_Id int NULL,
     Fecha_Actualizacion datetime NULL
@@ -2406,7 +2407,7 @@ CREATE TABLE Orden_Exterior_Detalle (
     Detalle_Recibido float NULL,
     Detalle_Desalmacenado float NULL,
     Detalle_Sugerido float NULL,
-    Detalle_Demanda varchar(200) NULL,
+    Detalle_Demanda float NULL,
     Detalle_Bonifica float NULL,
     Detalle_Factor_Unitario int NULL,
     Detalle_Costo_Bruto float NULL,
@@ -2480,7 +2481,7 @@ CREATE TABLE Orden_Local_Detalle (
     Detalle_Cancelado float NULL,
     Detalle_Recibido float NULL,
     Detalle_Sugerido float NULL,
-    Detalle_Demanda varchar(200) NULL,
+    Detalle_Demanda float NULL,
     Detalle_Bonifica float NULL,
     Detalle_Factor_Unitario int NULL,
     Detalle_Costo_Bruto float NULL,
@@ -2580,8 +2581,8 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Cantidad_Minima float NULL,
     Detalle_Cant_Transito float NULL,
     Detalle_Factor_Unitario int NULL,
-    Detalle_Comprometido varchar(200) NULL,
-    Detalle_Demanda varchar(200) NULL,
+    Detalle_Comprometido float NULL,
+    Detalle_Demanda float NULL,
     Detalle_Pedido_Esp float NULL,
     AxC_Rotacion_Dias varchar(200) NULL,
     AxC_Rotacion_Maximo float NULL,
@@ -2688,7 +2689,7 @@ CREATE TABLE Ticket_Detalle_Lote (
     Articulo_Id varchar(50) NULL,
     Lote_Numero varchar(200) NULL,
     Lote_Cantidad float NULL,
-    Lote_Vence varchar(200) NULL,
+    Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL
 )
 GO

@@ -308,6 +308,7 @@ CREATE TABLE INV_Cola_Existencias (
     Cola_Costo_Neto_Dolar float NULL,
     Cola_Tipo_Cambio float NULL,
     Cliente_Id bigint NULL,
-    Usuario_Id_Aplica int NULL
+    Usuario_Id_Aplica int NULL,
+    Cola_id int NULL
 )
 GO
