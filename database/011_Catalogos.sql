@@ -243,6 +243,8 @@ CREATE TABLE Articulo_Info (
     Suc_Id int NULL,
     Suc_Nombre varchar(255) NULL,
     Sustituto_Tipo varchar(255) NULL
+    Articulo_Distribucion_CEDI bit NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Articulo_Equivalente (

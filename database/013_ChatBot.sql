@@ -50,6 +50,11 @@ CREATE TABLE Articulo_x_Sucursal (
     Documento_tipo varchar(255) NULL,
     Prov_id int NULL,
     Axb_Activo bit NULL
+    AxS_Ultimo_Costo float NULL,
+    AxS_Ultimo_Costo_Dolar float NULL,
+    AxS_Costo_Actual_Dolar float NULL,
+    AxS_Precio_Fijo bit NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
 )
 GO
 

@@ -241,6 +241,9 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Fec_Ult_Entrada varchar(255) NULL,
     AxB_Fec_Ult_Salida varchar(255) NULL,
     AxB_Fec_Ult_Venta varchar(255) NULL
+    AxB_Fec_Ult_Compra datetime NULL,
+    AxB_Cant_Ult_Compra float NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Incidencia_Empleado (

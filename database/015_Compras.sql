@@ -22,5 +22,7 @@ CREATE TABLE Articulo_x_Compra (
     AxC_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id),
     Consecutivo int NULL
+    AxC_Fec_Primera_Compra datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO

@@ -156,6 +156,8 @@ CREATE TABLE Factura_Detalle_Pendiente_Entrega (
     PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id),
     Bodega_Id int NULL,
     Centro_Id bigint NULL
+    Detalle_Auditada int NULL,
+    PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
 )
 GO
 -- Layaways (020 TApartado, TApartadoEncabezado): the layaway header as the invoice header is
