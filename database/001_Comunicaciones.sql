@@ -29,3 +29,28 @@ CREATE TABLE Sincronizacion_Detalle (
     PRIMARY KEY (Emp_Id, Sinc_Tipo, Sinc_Id, Detalle_Id)
 )
 GO
+
+-- Branch synchronisation set-up (TSincroniza): the branches, catalogue tables and transaction tables it syncs.
+CREATE TABLE Sincroniza_Catalogos (
+    Tabla_Nombre varchar(128) NOT NULL,
+    Tabla_Grupo int NULL,
+    Tabla_LLaves varchar(1000) NULL,
+    Tabla_Columnas varchar(4000) NULL,
+    Tabla_Filtros varchar(1000) NULL,
+    Tabla_CampoFiltro_Fecha varchar(128) NULL,
+    Tabla_Orden int NULL
+)
+GO
+CREATE TABLE Sincroniza_Sucursales (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Suc_Nombre varchar(100) NULL,
+    Suc_Url varchar(255) NULL
+)
+GO
+CREATE TABLE Sincroniza_Transacciones (
+    Tabla_Nombre varchar(128) NOT NULL,
+    Tabla_LLaves varchar(1000) NULL,
+    Tabla_Orden int NULL
+)
+GO

@@ -22,6 +22,7 @@ GO
 -- Articulo_Variable and Articulo_Variable_Conjunto without a null check and Insert writes none of
 -- them, so they carry defaults.
 CREATE TABLE Articulo (
+    Articulo_Limite_Cantidad_Eco float NULL,
     Articulo_Compuesto bit NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,

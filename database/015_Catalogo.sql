@@ -191,6 +191,7 @@ CREATE TABLE Articulo_Sugerido (
 )
 GO
 CREATE TABLE Articulo_X_Bodega (
+    CC_id int NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Bodega_Id int NOT NULL,

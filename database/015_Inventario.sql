@@ -147,6 +147,7 @@ CREATE TABLE Proveedor (
 GO
 -- Orden_Local_Encabezado: local purchase orders (025 TOrdenLocal).
 CREATE TABLE Orden_Local_Encabezado (
+    Orden_Estado_Interfaz varchar(255) NULL,
     Emp_Id int NOT NULL, Suc_Id int NOT NULL, Orden_Id bigint NOT NULL, Bodega_Id int NULL, Prov_Id int NULL, Agencia_Id int NULL,
     Orden_Descuento_Global float NULL, Orden_Observacion varchar(500) NULL, Orden_Costo_Bruto float NULL, Orden_Descuento float NULL,
     Orden_ProntoPago float NULL, Orden_Impuesto float NULL, Orden_Gasto float NULL, Orden_Bonificacion_Monto float NULL,

@@ -101,6 +101,28 @@ GO
 -- TRepartidor (Repartidor_Asignado_Orden, Repartidor_En_Orden) read; the order classes of other
 -- parts add theirs with ALTER TABLE.
 CREATE TABLE Exp_Orden_Encabezado_Par (
+    Orden_Ubicacion_Lado varchar(255) NULL, Orden_Observaciones varchar(255) NULL,
+    Orden_Nivel2_Nombre varchar(255) NULL, Orden_Usuario_Borrado varchar(255) NULL, Orden_Nota_Pie varchar(255) NULL,
+    Orden_Fin_Registro datetime NULL, Orden_Suc_Factura int NULL, Orden_Longitud decimal(18,4) NULL,
+    Orden_Cliente varchar(255) NULL, Orden_Clase int NULL, Orden_Ubicacion_Localidad varchar(255) NULL,
+    Orden_Fec_Terminada datetime NULL, Orden_Usuario_Registro varchar(255) NULL, Orden_Fec_Activar datetime NULL,
+    Orden_Req_Factura bit NULL, Orden_Ubicacion_Nombre varchar(255) NULL, Orden_Total float NULL,
+    Orden_Latitud decimal(18,4) NULL, Orden_Fec_Factura datetime NULL, Orden_Fec_Ruta datetime NULL,
+    Orden_Fec_Imprime datetime NULL, Orden_Color_Nombre varchar(255) NULL, Orden_Descuento_Gravado float NULL,
+    CF_Id int NULL, Orden_Nivel4_Nombre varchar(255) NULL, Orden_Fec_Despacho datetime NULL,
+    Orden_Fec_Modificado datetime NULL, Orden_Descuento_Total float NULL, Orden_Liquidada int NULL,
+    Orden_Inicio_Registro datetime NULL, Consecutivo_Reparto int NULL, Zona_Id int NULL, Suc_Id_eCommerce int NULL,
+    Orden_Descuento_Exento float NULL, Orden_Usuario_Liquida int NULL, Orden_Usuario_Modificado varchar(255) NULL,
+    SubDoc_Id int NULL, Orden_Ecommerce bit NULL, CF_Tarjeta_Id varchar(255) NULL,
+    Identificacion_Id varchar(255) NULL, Orden_TipoDoc int NULL, Orden_Nivel3_Nombre varchar(255) NULL,
+    Venta_Tarjeta_Valida bit NULL, Orden_Fec_Borrado datetime NULL, Orden_Peso_Total float NULL,
+    Orden_Redondeo float NULL, Orden_Ubicacion_Referencia varchar(255) NULL,
+    Tipo_Vehiculo_Descripcion varchar(255) NULL, Cliente_Id int NULL, Orden_Cambio_Efectivo float NULL,
+    Orden_Ubicacion_Direccion varchar(255) NULL, Orden_Fec_Ruta_Prom datetime NULL,
+    Orden_Nota_Encabezado varchar(255) NULL, MonederoTarj_id varchar(255) NULL, Orden_Porc_Desc_Global float NULL,
+    Orden_Nivel1_Nombre varchar(255) NULL, Orden_Ubicacion_Num_Localidad varchar(255) NULL,
+    Orden_Num_SubOrdenes int NULL, Orden_Tipo_Entrega varchar(255) NULL, Orden_Fec_Pospuesto datetime NULL,
+    Eco_Venta_Id bigint NULL, Ubicacion_Id int NULL, Orden_Cubicaje_Total float NULL,
     Emp_Id int NOT NULL,
     CC_Id int NOT NULL,
     Orden_Id int NOT NULL,
@@ -110,11 +132,231 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
 )
 GO
 CREATE TABLE Exp_Orden_Encabezado (
+    Orden_Suc_Factura int NULL,
     Emp_Id int NOT NULL,
     CC_Id int NOT NULL,
     Orden_Id int NOT NULL,
     Repartidor_Id int NULL,
     Estatus_Id varchar(1) NULL,
     PRIMARY KEY (Emp_Id, CC_Id, Orden_Id)
+)
+GO
+
+-- Part 019 (EXPRESS): the order-time analysis, delivery, status, zone, location and courier tables,
+-- as 019's classes read and write them.
+CREATE TABLE Exp_Analisis_Tiempos_PAR (
+    Emp_Id smallint NULL,
+    CC_id smallint NULL,
+    Orden_Id int NULL,
+    Suc_Id smallint NULL,
+    Estatus varchar(20) NULL,
+    Ruta datetime NULL,
+    Terminada datetime NULL,
+    Duro datetime NULL,
+    Estimado datetime NULL,
+    Estimado_Cambio datetime NULL,
+    Estado varchar(20) NULL,
+    Duro_Orden datetime NULL,
+    Duro_Despacho datetime NULL,
+    Duro_Factura datetime NULL,
+    Duro_Ruta datetime NULL
+)
+GO
+CREATE TABLE Exp_Analisis_Tiempos_Por_Orden_PAR (
+    Emp_Id smallint NULL,
+    CC_id smallint NULL,
+    Suc_Id smallint NULL,
+    Orden_Id int NULL,
+    Estatus varchar(20) NULL,
+    Orden_Lista smallint NULL,
+    Suc_Nombre varchar(100) NULL,
+    Entro datetime NULL,
+    Salio datetime NULL,
+    Duro datetime NULL,
+    Orden datetime NULL,
+    Despacho datetime NULL,
+    Factura datetime NULL,
+    Ruta datetime NULL,
+    Terminada datetime NULL,
+    Duro_Orden datetime NULL,
+    Duro_Despacho datetime NULL,
+    Duro_Factura datetime NULL,
+    Duro_Ruta datetime NULL,
+    Estimado datetime NULL,
+    Estimado_Cambio datetime NULL,
+    Diferencia datetime NULL,
+    Retraso varchar(2) NULL,
+    Estado varchar(20) NULL
+)
+GO
+CREATE TABLE Exp_CallCenter_X_ZonaEntrega (
+    Emp_id int NULL,
+    CC_id int NULL,
+    Zona_id int NULL
+)
+GO
+CREATE TABLE Exp_Detalle_Pedido_Eco (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    NumeroOrden bigint NULL,
+    Articulo_Id varchar(255) NULL,
+    Detalle_Pedido decimal(18,4) NULL,
+    Detalle_Precio_Unit decimal(18,4) NULL
+)
+GO
+CREATE TABLE Exp_Entrega_Repartidor (
+    Entrega_Estado varchar(255) NULL,
+    Entrega_Fec_Actualizacion datetime NULL,
+    Entrega_Consecutivo bigint NULL,
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Suc_id int NULL,
+    Repartidor_Id int NULL,
+    Entrega_Monto float NULL
+)
+GO
+CREATE TABLE Exp_Entrega_Repartidor_detalle (
+    Entrega_Consecutivo bigint NULL,
+    Entrega_Consecutivo_Detalle int NULL,
+    Suc_Id_eCommerce int NULL,
+    Eco_Venta_Id int NULL,
+    Orden_Id int NULL,
+    Entrega_Nombre varchar(255) NULL,
+    Entrega_Direccion varchar(255) NULL,
+    Entrega_Localidad varchar(255) NULL,
+    Entrega_Telefono varchar(255) NULL,
+    Entrega_Observaciones varchar(255) NULL,
+    Entrega_Latitud decimal(18,4) NULL,
+    Entrega_Longitud decimal(18,4) NULL,
+    Entrega_Posicion_Cola int NULL,
+    Entrega_Estatus varchar(255) NULL,
+    Entrega_Total_Distancia varchar(255) NULL,
+    Entrega_Total_Duracion varchar(255) NULL,
+    Entrega_Peso_Total decimal(18,4) NULL,
+    Entrega_Cubicaje_Total decimal(18,4) NULL,
+    Entrega_Tipo_Vehiculo varchar(255) NULL,
+    Entrega_Fecha_Ingreso datetime NULL,
+    Entrega_Fecha_Inicio datetime NULL,
+    Entrega_Fecha_Fin datetime NULL,
+    Entrega_Latitud_Confirmacion decimal(18,4) NULL,
+    Entrega_Longitud_Confirmacion decimal(18,4) NULL,
+    Entrega_Fecha_Pausa datetime NULL
+)
+GO
+CREATE TABLE Exp_Entrega_Repartidor_tracking (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Repartidor_Id int NULL,
+    Orden_Id int NULL,
+    Eco_Venta_Id int NULL,
+    Estatus varchar(255) NULL,
+    Longitud float NULL,
+    Latitud float NULL,
+    Fecha_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE Exp_Estatus (
+    Estatus_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    Estatus_Id varchar(255) NULL
+)
+GO
+CREATE TABLE Exp_Orden_Historico (
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Orden_Id int NULL,
+    Ubicacion_Id int NULL,
+    Cliente_Id int NULL,
+    Fecha_Ingreso datetime NULL
+)
+GO
+CREATE TABLE Exp_Orden_Servicio_Impuesto_Par (
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Orden_Id int NULL,
+    Servicio_Id int NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Monto float NULL
+)
+GO
+CREATE TABLE Exp_Repartidor_x_sucursal (
+    Emp_id int NULL,
+    Repartidor_id int NULL,
+    Suc_id int NULL
+)
+GO
+CREATE TABLE Exp_Sucursal_Apoyo (
+    Emp_id int NULL,
+    Zona_id int NULL,
+    Suc_id int NULL
+)
+GO
+CREATE TABLE Exp_Ubicacion_Detalle (
+    Latitud float NULL,
+    Longitud float NULL,
+    Emp_Id int NULL,
+    Ubicacion_Id int NULL,
+    Detalle_Id int NULL,
+    Ubicacion_Nombre varchar(255) NULL,
+    Ubicacion_Localidad varchar(255) NULL,
+    Ubicacion_Num_Localidad varchar(255) NULL,
+    Nivel1_Id int NULL,
+    Nivel2_Id int NULL,
+    Nivel3_Id int NULL,
+    Nivel4_Id int NULL,
+    Ubicacion_Barrio varchar(255) NULL,
+    Color_Id int NULL,
+    Ubicacion_Lado varchar(255) NULL,
+    Ubicacion_Senas varchar(255) NULL,
+    CC_Id int NULL,
+    Zona_Id int NULL,
+    Ubicacion_Observaciones varchar(255) NULL,
+    Ubicacion_Ultima_Orden datetime NULL,
+    Ubicacion_Ultimo_CI varchar(255) NULL,
+    Ubicacion_Ultimo_RFC varchar(255) NULL,
+    Ubicacion_Ecommerce bit NULL
+)
+GO
+CREATE TABLE Exp_Ubicacion_Util (
+    Loc_Aplicada bit NULL,
+    Loc_Fecha_Aplicada datetime NULL,
+    Loc_Latitud_Final float NULL,
+    Loc_Longitud_Final float NULL,
+    Loc_Solicitud_Id varchar(255) NULL,
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Ubicacion_Id int NULL,
+    Detalle_Id bigint NULL,
+    Usuario_Id_Solicita int NULL,
+    Loc_Fecha_Solicitud datetime NULL,
+    Loc_Latitud_Inicial float NULL,
+    Loc_Longitud_Inicial float NULL,
+    Loc_Tipo_Contacto varchar(255) NULL,
+    Loc_Contacto varchar(255) NULL
+)
+GO
+CREATE TABLE Exp_Zona_Entrega (
+    Emp_id int NULL,
+    Zona_id int NULL,
+    Zona_Nombre varchar(255) NULL,
+    Suc_id_Despacho int NULL
+)
+GO
+CREATE TABLE Repartidor_x_Usuario (
+    Usuario_Id bigint NULL,
+    Emp_Id int NULL,
+    CC_Id int NULL,
+    Repartidor_Id bigint NULL,
+    Ult_Fec_Actualizacion datetime NULL
+)
+GO
+CREATE TABLE Pais_Servicio (
+    Pais_Id int NOT NULL,
+    Pais_Nombre varchar(100) NULL,
+    Pais_Codigo varchar(10) NULL,
+    Pais_Cordenadas varchar(4000) NULL,
+    Pais_Latitud_Default decimal(18,8) NULL,
+    Pais_Longitud_Default decimal(18,8) NULL
 )
 GO

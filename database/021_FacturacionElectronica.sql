@@ -27,6 +27,7 @@ CREATE TABLE Ticket_Encabezado (
 )
 GO
 CREATE TABLE Factura_Encabezado (
+    Tipo_Id int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,

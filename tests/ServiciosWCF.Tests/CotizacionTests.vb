@@ -10,9 +10,8 @@ Public Class CotizacionTests
 
     Private Const Emp As Integer = 19070
 
-    <Fact>
-    Public Sub Cotizacion_Insert_GuardaEncabezadoYSoloLineasConCantidad()
-        Dim llave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+    ''' <summary>A quotation of company 19070 with two lines (one without quantity), through WCFExpress; its id.</summary>
+    Private Function Insertar(llave As String) As Integer
         Dim datos As New DataSet
         Dim encabezado = datos.Tables.Add("Encabezado")
         For Each columna In {"Emp_Id", "CC_id", "Suc_Id", "Cotizacion_Precio_total", "Cotizacion_Cliente", "Cotizacion_Contacto",
@@ -29,7 +28,13 @@ Public Class CotizacionTests
 
         Dim respuesta = New WCFExpress().Cotizacion_Insert(llave, datos)
         Assert.StartsWith("ID:", respuesta)
-        Dim cotizacionId = CInt(respuesta.Substring(3))
+        Return CInt(respuesta.Substring(3))
+    End Function
+
+    <Fact>
+    Public Sub Cotizacion_Insert_GuardaEncabezadoYSoloLineasConCantidad()
+        Dim llave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim cotizacionId = Insertar(llave)
 
         Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
         Dim q As New TQuery(t.Conexion)
@@ -48,5 +53,16 @@ Public Class CotizacionTests
         Assert.True(lineas.Open(), lineas.MSG_Error)
         t.Conexion.Close()
         Assert.Equal({1}, lineas.Data.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Articulo_Id"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Cotizacion_ListKey_DevuelveElEncabezadoGuardado()
+        Dim llave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim cotizacionId = Insertar(llave)
+
+        Dim datos = New WCFExpress().Cotizacion_ListKey(llave, Emp, 1, 0, cotizacionId)
+
+        Assert.NotNull(datos)
+        Assert.Equal("Cliente 19070", CStr(datos.Tables("Encabezado").Rows(0)("Cotizacion_Cliente")))
     End Sub
 End Class
