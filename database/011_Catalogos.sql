@@ -23,6 +23,7 @@ GO
 -- them, so they carry defaults.
 CREATE TABLE Articulo (
     Suc_Id smallint NULL,
+    Articulo_Limite_Cantidad_Eco float NULL,
     Articulo_Compuesto bit NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,

@@ -122,6 +122,7 @@ CREATE TABLE Factura_Encabezado (
     Factura_FP_Apartado float NULL,
     Factura_Cedi bit NULL,
     Articulo_id varchar(255) NULL,
+    Tipo_Id int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
