@@ -64,13 +64,91 @@ Public Class ReportesTests
         Assert.Equal(323.0, CDbl(vFila("Venta_Total")))
     End Sub
 
+    ' A branch (and CEDI, policy...) of its own per test and run, so the reports see only the test's rows.
+    Private Shared _Ultimo As Integer
+    Private Shared Function NuevoId() As Integer
+        _Ultimo = Math.Max(_Ultimo + 1, CInt((DateTime.Now.Ticks \ 10000) Mod 1000000000))
+        Return _Ultimo
+    End Function
+
+    Private Shared Sub Insertar(pTabla As String, ParamArray pValores() As Object)
+        Dim vInsert As New TInsert(Conexion())
+        vInsert.Table = pTabla
+        For i = 0 To pValores.Length - 1 Step 2
+            vInsert.Into(CStr(pValores(i)), New TValue(pValores(i + 1)))
+        Next
+        Assert.True(vInsert.Execute(), vInsert.MSG_Error)
+    End Sub
+
+    Private Shared Function NuevaSucursal() As Integer
+        Dim vSuc = NuevoId()
+        Insertar("Sucursal", "Emp_Id", 1, "Suc_Id", vSuc, "Suc_Nombre", "Sucursal " & vSuc, "Zona_Id", 1)
+        Return vSuc
+    End Function
+
     <Fact>
-    Public Sub Un_reporte_cuyo_procedimiento_falta_devuelve_el_error_de_la_base()
-        Dim vReporte As New TRepInv_SaldosXDepartamento(New TParamRep With {
-            .Empresa = 1, .Sucursales = "1", .Bodegas = "1", .Departamentos = "1", .TodosArticulos = True})
-        Assert.False(vReporte.Generar())
-        Assert.Contains("Rep_Inv_ExistenciasXDep", vReporte.Msg_error, StringComparison.OrdinalIgnoreCase)
-        Assert.Contains("Rep_Inv_ExistenciasXDep", vReporte.Sql)
+    Public Sub Existencias_con_costo_filtran_por_cantidad_y_valoran_al_costo_de_la_sucursal()
+        Dim vSuc = NuevaSucursal()
+        Dim vArt = "R" & vSuc
+        Insertar("Articulo", "Emp_Id", 1, "Articulo_Id", vArt, "Articulo_Nombre", "Tornillo", "Articulo_Costo_Actual", 9)
+        Insertar("Articulo_x_Sucursal", "Emp_Id", 1, "Suc_Id", vSuc, "Articulo_Id", vArt, "AxS_Costo_Actual", 2.5)
+        Insertar("Articulo_X_Bodega", "Emp_Id", 1, "Suc_Id", vSuc, "Bodega_Id", 1, "Articulo_Id", vArt, "AxB_Existencia", 4)
+        Insertar("Articulo_X_Bodega", "Emp_Id", 1, "Suc_Id", vSuc, "Bodega_Id", 2, "Articulo_Id", vArt, "AxB_Existencia", 0)
+
+        Dim vParam As New TParamRep With {.Empresa = 1, .Sucursales = CStr(vSuc), .Bodegas = "1,2", .Articulos = "'" & vArt & "'",
+            .Cantidad_Existencia = 0}
+        Dim vReporte As New TRepInv_SaldosConCosto(vParam)
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables("SaldoConCosto").Rows.Cast(Of DataRow))
+        Assert.Equal(1, CInt(vFila("Bodega_Id")))
+        Assert.Equal(10.0, CDbl(vFila("Costo_Total")))
+
+        ' Specific articles asked for with none given stop before the procedure.
+        vParam.Articulos = ""
+        Assert.False(New TRepInv_SaldosConCosto(vParam).Generar())
+    End Sub
+
+    <Fact>
+    Public Sub Rendimiento_de_despacho_cuenta_las_lineas_por_usuario_y_hora_de_la_jornada()
+        Dim vCedi = NuevoId()
+        Dim vDia = New Date(2029, 4, 2)
+        For Each vMarca In {vDia.AddHours(10.1), vDia.AddHours(10.4), vDia.AddHours(10.7), vDia.AddHours(3)}
+            Insertar("Inv_Despacho_Tiempo", "Emp_Id", 1, "CEDI_Id", vCedi, "Suc_Id", 1, "Pedido_Id", 1, "SubPedido_Id", 1,
+                "Detalle_Id", vMarca.Minute + vMarca.Hour * 60, "Detalle_Usuario_Id", 1, "Detalle_Estado", "PR", "Detalle_Fecha", vMarca)
+        Next
+        For Each vEstado In {"AP", "PR"}
+            Insertar("Inv_Despacho_Encabezado", "Emp_Id", 1, "CEDI_Id", vCedi, "Suc_Id", 1, "Pedido_Id", If(vEstado = "AP", 1, 2),
+                "SubPedido_Id", 1, "Desp_Estado", vEstado, "Desp_Fecha_Prepara", vDia.AddHours(9))
+        Next
+
+        Dim vReporte As New TRep_Inv_DespRend(New TParamRep With {.Empresa = 1, .CEDI = vCedi, .Fecha_Inicio = vDia, .MinutosXLinea = 4})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        ' The 3 a.m. mark falls before the working day (4 to 21 h) the report passes.
+        Dim vHora = Assert.Single(vReporte.Datos.Tables("Rendimiento").Rows.Cast(Of DataRow))
+        Assert.Equal(10, CInt(vHora("Hora")))
+        Assert.Equal(3, CInt(vHora("Lineas")))
+        Assert.Equal(20.0, CDbl(vHora("Rendimiento")))
+        Assert.Equal(2, vReporte.Datos.Tables("Estados").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Politica_de_precios_lista_los_articulos_cuya_diferencia_llega_al_minimo()
+        Dim vSuc = NuevaSucursal()
+        Insertar("Precio_Politica", "Emp_Id", 1, "Politica_Id", vSuc, "Politica_Nombre", "Margen " & vSuc)
+        Insertar("Precio_Politica_X_Sucursal", "Emp_Id", 1, "Politica_Id", vSuc, "Suc_Id", vSuc)
+        For Each vPar In {({"A", 110}), ({"B", 101})}
+            Dim vArt = vPar(0) & vSuc
+            Insertar("Articulo", "Emp_Id", 1, "Articulo_Id", vArt, "Articulo_Nombre", "Articulo " & vArt)
+            Insertar("Precio_Politica_X_Articulo", "Emp_Id", 1, "Politica_Id", vSuc, "Articulo_Id", vArt)
+            Insertar("Precio_Articulo_x_Sucursal", "Emp_Id", 1, "Suc_Id", vSuc, "Articulo_Id", vArt, "PAxS_Precio1", 100,
+                "PAxS_Politica_Precio1", vPar(1))
+        Next
+
+        Dim vReporte As New TRepPre_PoliticaPrecio(New TParamRep With {.Empresa = 1, .Sucursal = vSuc, .Valor_Minimo = 5, .Articulos = " "})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables(0).Rows.Cast(Of DataRow))
+        Assert.Equal("A" & vSuc, CStr(vFila("Articulo_Id")))
+        Assert.Equal(10.0, CDbl(vFila("Diferencia")))
     End Sub
 
     <Fact>
