@@ -450,8 +450,9 @@ BEGIN
     ORDER BY X.Suc_Id, X.Bodega_Id, A.Depto_Id, X.Articulo_Id
 END
 GO
--- Stock card: the applied inventory movements (in or out as their type adds or takes stock) and the
--- sold lines of each article and warehouse in the range, in date order.
+-- Stock card: the applied (AP) or received (RE) inventory movements, in or out as their type adds or takes
+-- stock, the entry of a received transfer at its destination, and the sold lines of each article and
+-- warehouse in the range, in date order.
 CREATE PROCEDURE dbo.Rep_Inv_Kardex @Emp_Id int, @Sucursales varchar(max), @Bodegas varchar(max), @Articulos varchar(max), @Fecha_Inicio datetime, @Fecha_Fin datetime AS
 BEGIN
     SET NOCOUNT ON;
@@ -464,7 +465,14 @@ BEGIN
           FROM Mov_Inventario_Encabezado H
           JOIN Mov_Inventario_Detalle D ON D.Emp_Id = H.Emp_Id AND D.Suc_Id = H.Suc_Id AND D.Bodega_Id = H.Bodega_Id AND D.Mov_Id = H.Mov_Id
           JOIN Tipo_Mov_Inventario T ON T.Emp_Id = H.Emp_Id AND T.Tipo_Id = H.Tipo_Id
-          WHERE H.Mov_Estado = 'AP'
+          WHERE H.Mov_Estado IN ('AP', 'RE')
+          UNION ALL
+          SELECT H.Emp_Id, H.Suc_Destino, H.Bodega_Destino, D.Articulo_Id, H.Mov_Fecha_Recibido, 'MOV', CAST(H.Mov_Id AS bigint), T.Tipo_Nombre,
+                 D.Detalle_Cantidad, 0, D.Detalle_Costo_Unitario
+          FROM Mov_Inventario_Encabezado H
+          JOIN Mov_Inventario_Detalle D ON D.Emp_Id = H.Emp_Id AND D.Suc_Id = H.Suc_Id AND D.Bodega_Id = H.Bodega_Id AND D.Mov_Id = H.Mov_Id
+          JOIN Tipo_Mov_Inventario T ON T.Emp_Id = H.Emp_Id AND T.Tipo_Id = H.Tipo_Id
+          WHERE H.Mov_Estado = 'RE' AND H.Bodega_Destino IS NOT NULL
           UNION ALL
           SELECT V.Emp_Id, V.Suc_Id, V.Bodega_Id, V.Articulo_Id, E.Factura_Fecha, 'FAC', E.Factura_Id, 'VENTA', 0, V.Detalle_Cantidad, V.Detalle_Costo_Unitario
           FROM (SELECT Emp_Id, Suc_Id, Caja_Id, TipoDoc_Id, Factura_Id, Bodega_Id, Articulo_Id, Detalle_Cantidad, Detalle_Costo_Unitario FROM Factura_Detalle
@@ -647,7 +655,7 @@ BEGIN
     ORDER BY H.Suc_Id, H.Mov_Fecha, H.Mov_Id
 END
 GO
--- Applied inventory movements of the period (yyyymm) per branch and type, in and out.
+-- Applied (AP) or received (RE) inventory movements of the period (yyyymm) per branch and type, in and out.
 CREATE PROCEDURE dbo.Rpt_Inv_Contable_Resumido @Emp_Id int, @Sucursales varchar(max), @Periodo varchar(10) AS
 BEGIN
     SET NOCOUNT ON;
@@ -657,7 +665,7 @@ BEGIN
     JOIN Sucursal S ON S.Emp_Id = H.Emp_Id AND S.Suc_Id = H.Suc_Id
     JOIN Tipo_Mov_Inventario T ON T.Emp_Id = H.Emp_Id AND T.Tipo_Id = H.Tipo_Id
     WHERE H.Emp_Id = @Emp_Id AND CAST(H.Suc_Id AS varchar(20)) IN (SELECT LTRIM(RTRIM(value)) FROM STRING_SPLIT(@Sucursales, ','))
-      AND H.Mov_Estado = 'AP'
+      AND H.Mov_Estado IN ('AP', 'RE')
       AND CAST(YEAR(ISNULL(H.Mov_Fecha_Aplicado, H.Mov_Fecha)) * 100 + MONTH(ISNULL(H.Mov_Fecha_Aplicado, H.Mov_Fecha)) AS varchar(10)) = @Periodo
     GROUP BY H.Emp_Id, H.Suc_Id, S.Suc_Nombre, H.Tipo_Id, T.Tipo_Nombre, T.Tipo_Suma_Inventario
     ORDER BY H.Suc_Id, H.Tipo_Id
