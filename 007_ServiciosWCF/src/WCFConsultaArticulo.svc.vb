@@ -4,7 +4,6 @@ Imports WELVAVEX.ControlBussness
 
 ''' <summary>
 ''' Article lookup service: each operation goes to the TCatalogo method that does its work.
-''' Operations with no such method in the façade throw NotImplementedException.
 ''' </summary>
 <AspNetCompatibilityRequirements(RequirementsMode:=AspNetCompatibilityRequirementsMode.Required)>
 Public Class WCFConsultaArticulo
@@ -46,7 +45,7 @@ Public Class WCFConsultaArticulo
     End Function
 
     Public Function Articulo_Imagen_Consultar(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pArticulo_Id As String) As DataSet Implements IWCFConsultaArticulo.Articulo_Imagen_Consultar
-        Throw New NotImplementedException()
+        Return New TCatalogo().Consultar_Articulo(pConexion, pEmp_Id, pSuc_Id, pArticulo_Id)
     End Function
 
     Public Function Articulo_Sugerido_Insert(pConexion As String, pDatos As TRegArticuloSugerido, pParam As ParamFilter) As String Implements IWCFConsultaArticulo.Articulo_Sugerido_Insert
@@ -62,15 +61,15 @@ Public Class WCFConsultaArticulo
     End Function
 
     Public Function Empresa_List_Inicial(ByVal pParam As ParamFilter) As DataSet Implements IWCFConsultaArticulo.Empresa_List_Inicial
-        Throw New NotImplementedException()
+        Return New TCatalogo().Empresa_List_Sin_Usuario(pParam)
     End Function
 
     Public Function Sucursal_List(ByVal pUsuario As TRegSegUsuario, ByVal pParam As ParamFilter) As List(Of TRegSucursal) Implements IWCFConsultaArticulo.Sucursal_List
-        Throw New NotImplementedException()
+        Return New TCatalogo().Sucursal_List_ALL(pUsuario, pParam)
     End Function
 
     Public Function Sucursal_List_Inicial(ByVal pParam As ParamFilter) As DataSet Implements IWCFConsultaArticulo.Sucursal_List_Inicial
-        Throw New NotImplementedException()
+        Return New TCatalogo().Sucursal_ListSucCEDI_Inicial(pParam)
     End Function
 
     Public Function Sucursal_ListKey(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer) As TRegSucursal Implements IWCFConsultaArticulo.Sucursal_ListKey

@@ -4,7 +4,7 @@ Imports WELVAVEX.ControlBussness
 
 ''' <summary>
 ''' Dashboard service: each operation goes to the façade method that does its work (TDashboard,
-''' TCatalogo, TSeguridad). Operations with no such method in the façade throw NotImplementedException.
+''' TCatalogo, TSeguridad; the consolidation reads, TFacturacion).
 ''' </summary>
 <AspNetCompatibilityRequirements(RequirementsMode:=AspNetCompatibilityRequirementsMode.Required)>
 Public Class WCFDashboard
@@ -50,7 +50,7 @@ Public Class WCFDashboard
     End Function
 
     Public Function Regitros(ByVal pRegVentasDashboard As TRegVentasDashboard) As String Implements IWCFDashboard.Regitros
-        Throw New NotImplementedException()
+        Return New TDashboard().Ventas_Insert(pRegVentasDashboard)
     End Function
 
     Public Function Empresa_ListaDashboard() As List(Of TRegEmpresaDash) Implements IWCFDashboard.Empresa_ListaDashboard
@@ -222,23 +222,23 @@ Public Class WCFDashboard
     End Function
 
     Public Function Consultar_Ventas_Dashboard() As List(Of TRegVentasDashboard) Implements IWCFDashboard.Consultar_Ventas_Dashboard
-        Throw New NotImplementedException()
+        Return New TFacturacion().Consultar_Ventas_Dashboard()
     End Function
 
     Public Function Consultar_Metas_Dashboard() As List(Of TRegMetasDashboard) Implements IWCFDashboard.Consultar_Metas_Dashboard
-        Throw New NotImplementedException()
+        Return New TFacturacion().Consultar_Metas_Dashboard()
     End Function
 
     Public Function Consultar_Mermas_Dashboard() As List(Of TRegMermasDashboard) Implements IWCFDashboard.Consultar_Mermas_Dashboard
-        Throw New NotImplementedException()
+        Return New TFacturacion().Consultar_Mermas_Dashboard()
     End Function
 
     Public Function Consultar_Ticket_Promedio_Dashboard() As List(Of TRegTicketPromedioDashboard) Implements IWCFDashboard.Consultar_Ticket_Promedio_Dashboard
-        Throw New NotImplementedException()
+        Return New TFacturacion().Consultar_Ticket_Promedio_Dashboard()
     End Function
 
     Public Function Consultar_Lista_Diario() As List(Of TRegDiarioDashboard) Implements IWCFDashboard.Consultar_Lista_Diario
-        Throw New NotImplementedException()
+        Return New TFacturacion().Consultar_Lista_Diario()
     End Function
 
 End Class

@@ -91,6 +91,26 @@ Public Class TDashboard
     End Function
 
     ''' <summary>
+    ''' One sales record (WCFDashboard's Regitros), added to those kept; it takes no key, so it runs
+    ''' on the façade's own connection without ValidarConexion. "" when recorded.
+    ''' </summary>
+    Public Function Ventas_Insert(pDato As TRegVentasDashboard) As String
+        Dim vResultado As String = ""
+
+        Try
+            Dim vControl As New TDashVenta(_Transaccion.Conexion)
+            vControl.Col = pDato
+            If Not vControl.Insert() Then vResultado = vControl.MSG_Error
+        Catch ex As Exception
+            vResultado = ex.Message
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+
+        Return vResultado
+    End Function
+
+    ''' <summary>
     ''' There are three outcomes: the filled list on success, an empty list when the key is rejected
     ''' or Lista_Ventas_XML reports False, and Nothing when an exception is thrown. Check for
     ''' Nothing before iterating.

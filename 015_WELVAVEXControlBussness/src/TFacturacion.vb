@@ -3829,6 +3829,60 @@ Public Class TFacturacion
         Return mDatos
     End Function
 
+    ''' <summary>
+    ''' The consolidation reads as WCFDashboard calls them, with no key: as the *_ListaDashboard
+    ''' lists, they run on the façade's own connection without ValidarConexion. Nothing on failure.
+    ''' </summary>
+    Public Function Consultar_Ventas_Dashboard() As List(Of WELVAVEX.AccesoTablas.TRegVentasDashboard)
+        Try
+            Return New TDashboardFacturacion(_Transaccion.Conexion).Lista_Ventas()
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+    End Function
+
+    Public Function Consultar_Metas_Dashboard() As List(Of WELVAVEX.AccesoTablas.TRegMetasDashboard)
+        Try
+            Return New TDashboardFacturacion(_Transaccion.Conexion).Lista_Metas()
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+    End Function
+
+    Public Function Consultar_Mermas_Dashboard() As List(Of WELVAVEX.AccesoTablas.TRegMermasDashboard)
+        Try
+            Return New TDashboardFacturacion(_Transaccion.Conexion).Lista_Mermas()
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+    End Function
+
+    Public Function Consultar_Ticket_Promedio_Dashboard() As List(Of WELVAVEX.AccesoTablas.TRegTicketPromedioDashboard)
+        Try
+            Return New TDashboardFacturacion(_Transaccion.Conexion).Lista_Ticket_Promedio()
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+    End Function
+
+    Public Function Consultar_Lista_Diario() As List(Of WELVAVEX.AccesoTablas.TRegDiarioDashboard)
+        Try
+            Return New TDashboardFacturacion(_Transaccion.Conexion).Lista_Diario()
+        Catch ex As Exception
+            Return Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
+    End Function
+
     Public Function CajaCierreAutorizadorCierre_Insert(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegCajaCierreAutorizadorCierre) As String
         CajaCierreAutorizadorCierre_Insert = String.Empty
 

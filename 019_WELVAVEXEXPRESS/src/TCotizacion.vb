@@ -133,7 +133,6 @@ Public Class TCotizacion
             _SQL.Selected(New TField("A", "Cotizacion_Id"))
             _SQL.Selected(New TField("A", "Suc_Id"))
             _SQL.Selected(New TField("A", "Cotizacion_Precio_total"))
-            _SQL.Selected(New TField("B", "Cotizacion_Usuario"))
             _SQL.Selected(New TField("A", "Cotizacion_Cliente"))
             _SQL.Selected(New TField("A", "Cotizacion_Contacto"))
             _SQL.Selected(New TField("A", "Cotizacion_Direccion"))
