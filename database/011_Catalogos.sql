@@ -450,3 +450,33 @@ ALTER TABLE Vendedor ADD Vendedor_Apellido1 varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido2 varchar(255) NULL
 GO
+-- Sucursal_Meta: the monthly goals of a branch (TSucursalMeta), read by the dashboard
+-- consolidation (020 TDashboardFacturacion, 017 TDashboardData) by company, branch and Periodo.
+CREATE TABLE Sucursal_Meta (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Periodo varchar(20) NOT NULL,
+    Meta_Monto float NULL,
+    Meta_Dias_Habiles int NULL,
+    Porc_Merma float NULL,
+    Monto_Ticket_Promedio float NULL,
+    Meta_Fecha_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Periodo)
+)
+GO
+-- Tipo_Mov_Inventario: the inventory movement types (TTipoMovimiento); Tipo_Mov_Merma marks
+-- those the dashboard counts as shrinkage.
+CREATE TABLE Tipo_Mov_Inventario (
+    Emp_Id int NOT NULL,
+    Tipo_Id int NOT NULL,
+    Tipo_Nombre varchar(100) NULL,
+    Tipo_Estadistica bit NULL,
+    Tipo_Tipo_Movimiento int NULL,
+    Tipo_InterBodega bit NULL,
+    Tipo_Suma_Inventario bit NULL,
+    Tipo_Fec_Actualizacion datetime NULL,
+    Tipo_Mov_Merma bit NULL,
+    Tipo_Activo bit NULL,
+    PRIMARY KEY (Emp_Id, Tipo_Id)
+)
+GO

@@ -79,9 +79,7 @@ Namespace Global.System.Data.OleDb
                                        tabla.Columns.Add(If(Convert.ToString(l.GetValue(i)), "F" & (i + 1)))
                                    Next
                                    While l.Read()
-                                       Dim valores(l.FieldCount - 1) As Object
-                                       l.GetValues(valores)
-                                       filas.Add(valores)
+                                       filas.Add(Enumerable.Range(0, tabla.Columns.Count).Select(Function(i) If(i < l.FieldCount, l.GetValue(i), Nothing)).ToArray())
                                    End While
                                    For i = 0 To tabla.Columns.Count - 1
                                        Dim primero = filas.Select(Function(f) f(i)).FirstOrDefault(Function(v) v IsNot Nothing)
