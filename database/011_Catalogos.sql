@@ -480,3 +480,155 @@ CREATE TABLE Tipo_Mov_Inventario (
     PRIMARY KEY (Emp_Id, Tipo_Id)
 )
 GO
+-- The article's classification, taxes and sale discounts, as the article lookup (TArticuloImagen
+-- Consultar_Articulo: the article's general data, its branch taxes and the discounts in force for
+-- the branch by article, category, department and supplier) and their catalogs read them.
+CREATE TABLE Categoria_Articulo (
+    Emp_Id int NOT NULL,
+    Categoria_Id int NOT NULL,
+    Categoria_Nombre varchar(255) NULL,
+    Categoria_Etiqueta_Titulo varchar(255) NULL,
+    Categoria_Meta_Descripcion varchar(500) NULL,
+    Categoria_Imagen_Menu varchar(500) NULL,
+    Categoria_Imagen_Header varchar(500) NULL,
+    Categoria_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Categoria_Id)
+)
+GO
+CREATE TABLE SubCategoria_Articulo (
+    Emp_Id int NOT NULL,
+    Categoria_Id int NOT NULL,
+    SubCategoria_Id int NOT NULL,
+    SubCategoria_Nombre varchar(255) NULL,
+    SubCategoria_Etiqueta_Titulo varchar(255) NULL,
+    SubCategoria_Meta_Descripcion varchar(500) NULL,
+    SubCategoria_Imagen_Menu varchar(500) NULL,
+    SubCategoria_Imagen_Header varchar(500) NULL,
+    SubCategoria_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Categoria_Id, SubCategoria_Id)
+)
+GO
+CREATE TABLE Casa (
+    Emp_Id int NOT NULL,
+    Casa_Id int NOT NULL,
+    Casa_Nombre varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Casa_Id)
+)
+GO
+CREATE TABLE Tipo_Articulo (
+    Emp_Id int NOT NULL,
+    Tipo_Articulo_Id int NOT NULL,
+    Tipo_Articulo_Nombre varchar(255) NULL,
+    Tipo_Articulo_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Tipo_Articulo_Id)
+)
+GO
+CREATE TABLE Impuesto_Articulo (
+    Emp_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Impuesto_Id int NOT NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Porcentaje float NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id, Impuesto_Id)
+)
+GO
+CREATE TABLE Impuesto_Sucursal (
+    Emp_Id int NOT NULL,
+    Impuesto_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Impuesto_Porcentaje float NULL,
+    Impuesto_Aplica_Venta bit NULL,
+    Impuesto_Aplica_Compra bit NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Impuesto_Id, Suc_Id)
+)
+GO
+CREATE TABLE Descuento_Venta (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Tipo_Id int NULL,
+    Descuento_Nombre varchar(255) NULL,
+    Descuento_Monto float NULL,
+    Descuento_Monto_Credito float NULL,
+    Descuento_Monto_Tarjeta float NULL,
+    Descuento_Precio int NULL,
+    Descuento_Precio_Default bit NULL,
+    Descuento_Fecha_Inicio datetime NULL,
+    Descuento_Fecha_Final datetime NULL,
+    Descuento_Hora_Inicio datetime NULL,
+    Descuento_Hora_Final datetime NULL,
+    Descuento_Dia1 bit NULL,
+    Descuento_Dia2 bit NULL,
+    Descuento_Dia3 bit NULL,
+    Descuento_Dia4 bit NULL,
+    Descuento_Dia5 bit NULL,
+    Descuento_Dia6 bit NULL,
+    Descuento_Dia7 bit NULL,
+    Descuento_Aplica_Express bit NULL,
+    Descuento_Aplica_Automatico bit NULL,
+    Descuento_Aplica_Pago_Tarjeta bit NULL,
+    Descuento_Aplica_Cliente bit NULL,
+    Descuento_Aplica_Tipo_Cliente bit NULL,
+    Descuento_Aplica_Marca_Comercial bit NULL,
+    Descuento_Aplica_Volumen bit NULL,
+    Descuento_Global bit NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Sucursal (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Articulo (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Descuento_Porcentaje float NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Articulo_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Categoria (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Categoria_Id int NOT NULL,
+    SubCategoria_Id int NULL,
+    SubCategoria2_Id int NULL,
+    SubCategoria3_Id int NULL,
+    SubCategoria4_Id int NULL,
+    Porcentaje_Contado float NULL,
+    Porcentaje_Credito float NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO
+CREATE TABLE Descuento_Venta_Departamento (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Depto_Id int NOT NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Depto_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Proveedor (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Prov_Id int NOT NULL,
+    Categoria_Id int NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL
+)
+GO

@@ -20,6 +20,10 @@ CREATE OPERATOR & (LEFTARG = boolean, RIGHTARG = boolean, FUNCTION = sql_bool_an
 CREATE FUNCTION sql_int_like(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
 CREATE OPERATOR ~~ (LEFTARG = integer, RIGHTARG = text, FUNCTION = sql_int_like);
 
+-- a number column equal to a text column (a parameter's value): SQL Server converts the text
+CREATE FUNCTION sql_int_eq_citext(integer, citext) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text = $2::text';
+CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = citext, FUNCTION = sql_int_eq_citext);
+
 -- '+' between strings, and datetime + days
 CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 CREATE FUNCTION sql_add_days(timestamp, numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1 + $2 * interval ''1 day''';

@@ -84,6 +84,29 @@ Public Class ConsolidacionConsultaExcelTests
         Assert.Equal("Sucursal 40700", Assert.Single(vServicio.Sucursal_List(vUsuario, New ParamFilter With {.Empresa = Emp, .EsCedi = False, .TipoFiltro = TParam.Ninguno})).Nombre)
     End Sub
 
+    ' Article lookup: an article of the branch with its image is read with its classification and price.
+    <Fact>
+    Public Sub ConsultaArticulo_ArticuloImagenConsultar()
+        Sucursal()
+        For Each vTabla In {"Articulo_Imagenes", "Articulo_x_Sucursal", "Articulo", "Categoria_Articulo", "SubCategoria_Articulo", "Departamento", "Casa", "Marca", "Tipo_Articulo"}
+            Ejecutar("Delete From " & vTabla & " Where Emp_Id = @p0", Emp)
+        Next
+        Ejecutar("Insert Into Articulo (Emp_Id, Articulo_Id, Articulo_Nombre, Articulo_Codigo_Hijo, Articulo_Factor_Unitario, Categoria_Id, SubCategoria_Id, Depto_Id, Casa_Id, Marca_Id, Tipo_Articulo_Id) " &
+                 "Values (@p0, 'ART-40700', 'Cafe molido', '', 1, 1, 1, 1, 1, 1, 1)", Emp)
+        For Each vCatalogo In {"Categoria_Articulo (Emp_Id, Categoria_Id, Categoria_Nombre) Values (@p0, 1, 'Bebidas')",
+                               "SubCategoria_Articulo (Emp_Id, Categoria_Id, SubCategoria_Id, SubCategoria_Nombre) Values (@p0, 1, 1, 'Cafe')",
+                               "Departamento (Emp_Id, Depto_Id, Depto_Nombre) Values (@p0, 1, 'Abarrotes')", "Casa (Emp_Id, Casa_Id, Casa_Nombre) Values (@p0, 1, 'Casa')",
+                               "Marca (Emp_Id, Marca_Id, Marca_Nombre) Values (@p0, 1, 'Marca')", "Tipo_Articulo (Emp_Id, Tipo_Articulo_Id, Tipo_Articulo_Nombre) Values (@p0, 1, 'Normal')",
+                               "Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1) Values (@p0, 1, 'ART-40700', 99)"}
+            Ejecutar("Insert Into " & vCatalogo, Emp)
+        Next
+        Dim vServicio As New WCFConsultaArticulo()
+        Assert.StartsWith("Path:", vServicio.Articulo_Imagen_Insert(Token(), New TRegArticuloImagen With {.Emp_Id = Emp, .Articulo_Id = "ART-40700", .Path = "cafe.jpg", .Principal = True}))
+
+        Dim vGeneral = vServicio.Articulo_Imagen_Consultar(Token(), Emp, 1, "ART-40700").Tables("General").Rows(0)
+        Assert.Equal({"Cafe molido", "Bebidas", "99"}, {CStr(vGeneral("Articulo_Nombre")), CStr(vGeneral("Categoria_Nombre")), CStr(vGeneral("AxS_Precio1"))})
+    End Sub
+
     ' Excel load: the rows of the Codigos sheet of a workbook, its first row naming the columns.
     <Fact>
     Public Sub CatalogoAux3_CargaArchivo_LeeLaHojaCodigos()
