@@ -54,6 +54,7 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Ultimo_Costo_Dolar float NULL,
     AxS_Costo_Actual_Dolar float NULL,
     AxS_Precio_Fijo bit NULL,
+    AxS_Porc_Impuesto float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
 )
 GO
