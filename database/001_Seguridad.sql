@@ -148,8 +148,8 @@ CREATE TABLE Seg_Menu (
     Menu_Imagen_Grupo varchar(255) NULL,
     Menu_CSS varchar(100) NULL,
     Menu_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Modulo_Id, Menu_Id),
-    BD_Id int NULL
+    BD_Id int NULL,
+    PRIMARY KEY (Modulo_Id, Menu_Id)
 )
 GO
 CREATE TABLE Seg_Menu_Opciones (
@@ -561,7 +561,6 @@ CREATE TABLE Cadena (
     Emp_Id int NOT NULL,
     Cadena_Id int NOT NULL,
     Cadena_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Cadena_Id),
     Cadena_Cuenta_Conta_Nombre_Red varchar(255) NULL,
     Cadena_Cuenta_Conta_Red varchar(255) NULL,
     Cadena_Descripcion_Apartados varchar(255) NULL,
@@ -570,16 +569,17 @@ CREATE TABLE Cadena (
     Cadena_Tipo_Asiento_Apartados varchar(255) NULL,
     Cadena_Tipo_Asiento_Movimientos varchar(255) NULL,
     Cadena_Tipo_Asiento_Ventas varchar(255) NULL,
-    Cadena_UtilizaCentroCosto bit NULL
+    Cadena_UtilizaCentroCosto bit NULL,
+    PRIMARY KEY (Emp_Id, Cadena_Id)
 )
 GO
 CREATE TABLE Nivel1 (
     Emp_Id int NOT NULL,
     Nivel1_Id int NOT NULL,
     Nivel1_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id),
     Nivel1_Email varchar(255) NULL,
-    Nivel1_Notificar bit NULL
+    Nivel1_Notificar bit NULL,
+    PRIMARY KEY (Emp_Id, Nivel1_Id)
 )
 GO
 CREATE TABLE Nivel2 (
@@ -587,9 +587,9 @@ CREATE TABLE Nivel2 (
     Nivel1_Id int NOT NULL,
     Nivel2_Id int NOT NULL,
     Nivel2_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id),
     Nivel2_Email varchar(255) NULL,
-    Nivel2_Notificar bit NULL
+    Nivel2_Notificar bit NULL,
+    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id)
 )
 GO
 CREATE TABLE Nivel3 (
@@ -598,9 +598,9 @@ CREATE TABLE Nivel3 (
     Nivel2_Id int NOT NULL,
     Nivel3_Id int NOT NULL,
     Nivel3_Nombre varchar(100) NULL,
-    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id),
     Nivel3_Email varchar(255) NULL,
-    Nivel3_Notificar bit NULL
+    Nivel3_Notificar bit NULL,
+    PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id)
 )
 GO
 CREATE TABLE Zona (

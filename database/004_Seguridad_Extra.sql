@@ -93,6 +93,7 @@ CREATE FUNCTION dbo.FN_Seg_EmpCad_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RE
     WHERE U.Usuario_Id = @Usuario_Id
 )
 
+GO
 -- 004_WELVAVEXSeguridad/src/TSegMenuOpcionesXPerfil.cs:38
 CREATE TABLE Seg_MenuOpciones (
     Opcion_Nombre varchar(255) NULL,

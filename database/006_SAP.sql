@@ -339,6 +339,7 @@ BEGIN
     SELECT Valor FROM Contador_Cadena WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
 END
 
+GO
 -- 006_WELVAVEXSAP/src/TAsientos.vb:126
 CREATE TABLE Cadena_Tipo_Asientos (
     Tipo_Asiento_id int NULL,

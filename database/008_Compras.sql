@@ -116,31 +116,22 @@ CREATE TABLE Proveedor_Agencia (
 GO
 -- Articulo_x_Proveedor_Agencia: an article's cost at a supplier agency.
 CREATE TABLE Articulo_x_Proveedor_Agencia (
-    AxPA_Impuesto_Especifico float NULL, AxPA_Monto_Estiba float NULL, Cotizacion_Cliente varchar(255) NULL,
+    AxPA_Impuesto_Especifico float NULL,
+    AxPA_Monto_Estiba float NULL,
+    Cotizacion_Cliente varchar(255) NULL,
     Emp_Id int NOT NULL,
     Articulo_Id varchar(50) NOT NULL,
     Prov_Id int NOT NULL,
     Agencia_Id int NOT NULL,
     AxPA_Costo float NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id),
     AxPA_Bonificacion_Monto float NULL,
-    AxPA_Impuesto_Especifico float NULL,
-    AxPA_Monto_Estiba float NULL,
     AxPA_Desc_Comercial int NULL,
     AxPA_Desc_Financiero int NULL,
     AxPA_Disponible bit NULL,
     AxPA_Factor_Empaque float NULL,
     AxPA_Fec_Actualizacion datetime NULL,
     AxPA_Parte varchar(255) NULL,
-    AxPA_Precio_Maximo decimal(18,4) NULL
-    AxPA_Parte varchar(50) NULL,
-    AxPA_Bonificacion_Monto float NULL,
-    AxPA_Impuesto_Especifico float NULL,
-    AxPA_Monto_Estiba float NULL,
-    AxPA_Desc_Financiero float NULL,
-    AxPA_Desc_Comercial float NULL,
-    AxPA_Factor_Empaque float NULL,
-    AxPA_Disponible bit NULL,
+    AxPA_Precio_Maximo decimal(18,4) NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id)
 )
 GO
@@ -151,9 +142,9 @@ CREATE TABLE Prov_Def_Descuentos (
     DefDesc_Id int NOT NULL,
     DefDesc_Nombre varchar(100) NULL,
     DefDesc_Aplica_Fecha bit NULL,
-    PRIMARY KEY (Emp_Id, DefDesc_Id),
     DefDesc_Aplica_Precio bit NULL,
-    DefDesc_Fec_Actualizacion datetime NULL
+    DefDesc_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, DefDesc_Id)
 )
 GO
 -- Articulo_Prov_Agencia_Descuento: the percentage of a definition for an article at an agency;
@@ -276,16 +267,6 @@ CREATE TABLE CentroCompras_Encabezado (
     CC_Fec_Actualizacion datetime NULL
 )
 GO
--- EsquemaEmail: first read at TSugerido.8.vb.
-CREATE TABLE EsquemaEmail (
-    Email_Seccion int NULL,
-    Email_Html varchar(200) NULL,
-    Email_Etiquetas varchar(200) NULL,
-    Email_Tipo int NULL,
-    Email_Posicion varchar(200) NULL,
-    Email_Parametros varchar(200) NULL
-)
-GO
 -- Impuesto_Articulo: first read at TSugerido.6.vb.
 CREATE TABLE Impuesto_Articulo (
     Emp_id int NULL,
@@ -314,7 +295,11 @@ CREATE TABLE Impuesto_Sucursal (
     Articulo_Decimales varchar(200) NULL,
     Articulo_Id int NULL,
     Articulo_Nombre varchar(200) NULL,
-    Sugerido_Id int NULL
+    Sugerido_Id int NULL,
+    TipoDoc_id smallint NULL,
+    Caja_id smallint NULL,
+    Factura_id int NULL,
+    Total float NULL
 )
 GO
 -- Inv_Cola_SugeridoDistribuido: first read at TSugerido.4.vb.

@@ -146,10 +146,9 @@ CREATE TABLE Articulo (
     Articulo_Variable bit NOT NULL DEFAULT 0,
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
-    Articulo_Limite_Cantidad_Eco float NULL,
     Equivalente_Id varchar(255) NULL,
-    Grupo_Obs_ID int NULL
+    Grupo_Obs_ID int NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Articulo_Info (
@@ -240,10 +239,9 @@ CREATE TABLE Articulo_Info (
     Articulo_Precio_Maximo decimal(18,4) NULL,
     Articulo_Precio_Maximo_Publico decimal(18,4) NULL,
     Articulo_Venta_Ecommerce bit NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
     Suc_Id int NULL,
     Suc_Nombre varchar(255) NULL,
-    Sustituto_Tipo varchar(255) NULL
+    Sustituto_Tipo varchar(255) NULL,
     Articulo_Distribucion_CEDI bit NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)
 )
@@ -546,6 +544,7 @@ CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Usuario(@Usuario_Id int) RETURNS TABLE AS
     WHERE U.Usuario_Id = @Usuario_Id
 )
 
+GO
 -- Catalogos tables of 011 the catalog classes read and write (columns as the code names them).
 -- 011_WELVAVEXCatalogos/src/TAfiliadoParentesco.vb:44
 CREATE TABLE Afiliado_Parentesco (
@@ -2881,71 +2880,12 @@ CREATE TABLE Tipo_Mov_Inventario (
     PRIMARY KEY (Emp_Id, Tipo_Id)
 )
 GO
--- The article's classification, taxes and sale discounts, as the article lookup (TArticuloImagen
--- Consultar_Articulo: the article's general data, its branch taxes and the discounts in force for
--- the branch by article, category, department and supplier) and their catalogs read them.
-CREATE TABLE Categoria_Articulo (
-    Emp_Id int NOT NULL,
-    Categoria_Id int NOT NULL,
-    Categoria_Nombre varchar(255) NULL,
-    Categoria_Etiqueta_Titulo varchar(255) NULL,
-    Categoria_Meta_Descripcion varchar(500) NULL,
-    Categoria_Imagen_Menu varchar(500) NULL,
-    Categoria_Imagen_Header varchar(500) NULL,
-    Categoria_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Categoria_Id)
-)
-GO
-CREATE TABLE SubCategoria_Articulo (
-    Emp_Id int NOT NULL,
-    Categoria_Id int NOT NULL,
-    SubCategoria_Id int NOT NULL,
-    SubCategoria_Nombre varchar(255) NULL,
-    SubCategoria_Etiqueta_Titulo varchar(255) NULL,
-    SubCategoria_Meta_Descripcion varchar(500) NULL,
-    SubCategoria_Imagen_Menu varchar(500) NULL,
-    SubCategoria_Imagen_Header varchar(500) NULL,
-    SubCategoria_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Categoria_Id, SubCategoria_Id)
-)
-GO
-CREATE TABLE Casa (
-    Emp_Id int NOT NULL,
-    Casa_Id int NOT NULL,
-    Casa_Nombre varchar(255) NULL,
-    PRIMARY KEY (Emp_Id, Casa_Id)
-)
-GO
 CREATE TABLE Tipo_Articulo (
     Emp_Id int NOT NULL,
     Tipo_Articulo_Id int NOT NULL,
     Tipo_Articulo_Nombre varchar(255) NULL,
     Tipo_Articulo_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, Tipo_Articulo_Id)
-)
-GO
-CREATE TABLE Impuesto_Articulo (
-    Emp_Id int NOT NULL,
-    Articulo_Id varchar(50) NOT NULL,
-    Impuesto_Id int NOT NULL,
-    Impuesto_Monto float NULL,
-    Impuesto_Porcentaje float NULL,
-    Impuesto_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Impuesto_Id)
-)
-GO
-CREATE TABLE Impuesto_Sucursal (
-    Emp_Id int NOT NULL,
-    Impuesto_Id int NOT NULL,
-    Suc_Id int NOT NULL,
-    Impuesto_Porcentaje float NULL,
-    Impuesto_Aplica_Venta bit NULL,
-    Impuesto_Aplica_Compra bit NULL,
-    Impuesto_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Impuesto_Id, Suc_Id)
 )
 GO
 CREATE TABLE Descuento_Venta (
@@ -2979,6 +2919,8 @@ CREATE TABLE Descuento_Venta (
     Descuento_Global bit NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Descuento_Dia float NULL,
+    Articulo_Activo_Venta bit NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id)
 )
 GO
@@ -2988,6 +2930,9 @@ CREATE TABLE Descuento_Venta_Sucursal (
     Suc_Id int NOT NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL,
+    Articulo_Id varchar(50) NULL,
+    Descuento_Porcentaje float NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
 )
 GO
@@ -2998,6 +2943,14 @@ CREATE TABLE Descuento_Venta_Articulo (
     Descuento_Porcentaje float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Categoria_Id int NULL,
+    Porcentaje_Contado float NULL,
+    SubCategoria_Id int NULL,
+    SubCategoria2_Id int NULL,
+    SubCategoria3_Id int NULL,
+    SubCategoria4_Id int NULL,
+    Porcentaje_Credito float NULL,
+    Depto_Id int NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Articulo_Id)
 )
 GO
@@ -3012,7 +2965,8 @@ CREATE TABLE Descuento_Venta_Categoria (
     Porcentaje_Contado float NULL,
     Porcentaje_Credito float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int NULL,
+    Prov_Id int NULL
 )
 GO
 CREATE TABLE Descuento_Venta_Departamento (
@@ -3030,6 +2984,7 @@ CREATE TABLE Descuento_Venta_Proveedor (
     Prov_Id int NOT NULL,
     Categoria_Id int NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL
 )
 GO

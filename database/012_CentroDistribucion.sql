@@ -4,7 +4,14 @@
 -- TDespachoTiempo and TGuia read and write them.
 
 CREATE TABLE Inv_Despacho_Encabezado (
-    Desp_Facturado bit NULL, Desp_Transporte_Fecha datetime NULL, Consecutivo int NULL, Desp_Tiempo_Preparacion int NULL, Prov_Distribuye bit NULL, Desp_Transporte bit NULL, Asiento_Id int NULL, Desp_Fecha_Conteo datetime NULL,
+    Desp_Facturado bit NULL,
+    Desp_Transporte_Fecha datetime NULL,
+    Consecutivo int NULL,
+    Desp_Tiempo_Preparacion int NULL,
+    Prov_Distribuye bit NULL,
+    Desp_Transporte bit NULL,
+    Asiento_Id int NULL,
+    Desp_Fecha_Conteo datetime NULL,
     Emp_Id int NOT NULL,
     CEDI_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -51,7 +58,11 @@ CREATE TABLE Inv_Despacho_Encabezado (
 GO
 
 CREATE TABLE Inv_Despacho_Detalle (
-    Detalle_Comprometido float NULL, Consecutivo int NULL, detalle_Cantidad_Picking int NULL, Detalle_Cantidad_Picking_Cero float NULL, Bodega_CEDI int NULL,
+    Detalle_Comprometido float NULL,
+    Consecutivo int NULL,
+    detalle_Cantidad_Picking int NULL,
+    Detalle_Cantidad_Picking_Cero float NULL,
+    Bodega_CEDI int NULL,
     Emp_Id int NOT NULL,
     CEDI_Id int NOT NULL,
     Suc_Id int NOT NULL,

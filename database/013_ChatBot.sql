@@ -21,11 +21,9 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Margen5 float NULL,
     AxS_Margen6 float NULL,
     AxS_Activo_Venta bit NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id),
     AXS_Limite_Desc float NULL,
     AxS_ABC varchar(255) NULL,
     AxS_ABC_Auto bit NULL,
-    AxS_Costo_Actual_Dolar float NULL,
     AxS_Costo_Anterior float NULL,
     AxS_Costo_Bruto float NULL,
     AxS_Costo_Bruto_Dolar float NULL,
@@ -38,7 +36,6 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Impuesto float NULL,
     AxS_Margen float NULL,
     AxS_Porc_Descuento float NULL,
-    AxS_Porc_Impuesto float NULL,
     AxS_Porc_Pronto_Pago float NULL,
     AxS_Precio float NULL,
     AxS_Precio_Fijo int NULL,
@@ -49,12 +46,7 @@ CREATE TABLE Articulo_x_Sucursal (
     Documento_id int NULL,
     Documento_tipo varchar(255) NULL,
     Prov_id int NULL,
-    Axb_Activo bit NULL
-    AxS_Ultimo_Costo float NULL,
-    AxS_Ultimo_Costo_Dolar float NULL,
-    AxS_Costo_Actual_Dolar float NULL,
-    AxS_Precio_Fijo bit NULL,
-    AxS_Porc_Impuesto float NULL,
+    Axb_Activo bit NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
 )
 GO

@@ -104,8 +104,8 @@ CREATE TABLE Autorizador_Servicio_x_Sucursal (
     Autorizador_Id int NOT NULL,
     Suc_Id int NOT NULL,
     AxS_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Autorizador_Id, Suc_Id),
-    AxS_CodigoInterno varchar(255) NULL
+    AxS_CodigoInterno varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Autorizador_Id, Suc_Id)
 )
 GO
 CREATE TABLE Caja_Resolucion (
@@ -176,11 +176,11 @@ CREATE TABLE Caja (
     Caja_Fec_Ult_Cierre_Z_Mensual datetime NOT NULL DEFAULT '1900-01-01',
     Caja_Journal bit NULL,
     Caja_Transaccion_Ficohsa bit NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id),
     Caja_Anulacion varchar(255) NULL,
     Caja_CreditoFiscal varchar(255) NULL,
     Caja_Nota varchar(255) NULL,
-    Caja_Ticket varchar(255) NULL
+    Caja_Ticket varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id)
 )
 GO
 CREATE TABLE SubDocumento (
@@ -190,7 +190,6 @@ CREATE TABLE SubDocumento (
     Doc_Id int NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NULL,
     SubDoc_EsFacturaElectronica bit NULL,
-    PRIMARY KEY (Emp_Id, SubDoc_Id),
     Consecutivo int NULL,
     SubDoc_Comportamiento varchar(255) NULL,
     SubDoc_Control_Resolucion bit NULL,
@@ -199,7 +198,8 @@ CREATE TABLE SubDocumento (
     SubDoc_Fec_Actualizacion datetime NULL,
     SubDoc_Id_Referencia bigint NULL,
     SubDoc_Solicita_Identificacion_Monto float NULL,
-    SubDoc_Solicita_Identificacion_PV varchar(255) NULL
+    SubDoc_Solicita_Identificacion_PV varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, SubDoc_Id)
 )
 GO
 CREATE TABLE Articulo_Sugerido (
@@ -236,14 +236,11 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Promedio_Estacion decimal(18,4) NULL,
     AxB_Activo bit NULL,
     AxB_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id),
     AxB_Cant_Ult_Compra float NULL,
     AxB_Fec_Ult_Compra varchar(255) NULL,
     AxB_Fec_Ult_Entrada varchar(255) NULL,
     AxB_Fec_Ult_Salida varchar(255) NULL,
-    AxB_Fec_Ult_Venta varchar(255) NULL
-    AxB_Fec_Ult_Compra datetime NULL,
-    AxB_Cant_Ult_Compra float NULL,
+    AxB_Fec_Ult_Venta varchar(255) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO
@@ -285,7 +282,6 @@ CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
     SubDoc_Tipo_Es_Sucursal_FE bit NULL,
     SubDoc_Tipo_Consecutivo_Cliente_FE bit NULL,
-    SubDoc_Tipo_Destino varchar(255) NULL,
     SubDoc_Codigo_Interfaz varchar(255) NULL,
     SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL,
     SubDoc_Tipo_Nombre varchar(255) NULL

@@ -298,8 +298,8 @@ CREATE TABLE Autorizador_Tarjeta (
     Autorizador_Monto_Minimo_Voucher decimal(18,2) NULL,
     Autorizador_Terminal_Operacion varchar(50) NULL,
     Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Autorizador_Id),
-    Autorizador_Fec_Actualizacion datetime NULL
+    Autorizador_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Autorizador_Id)
 )
 GO
 CREATE TABLE Articulo_x_Proveedor (
@@ -318,9 +318,9 @@ CREATE TABLE Articulo_x_Proveedor (
     Prov_Bonificacion_Monto float NULL,
     Prov_Precio_Maximo decimal(18,4) NULL,
     Prov_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id),
     AXP_Costo float NULL,
-    AXP_Parte varchar(255) NULL
+    AXP_Parte varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id)
 )
 GO
 CREATE TABLE Inv_Pedido_Web_Estatus (
@@ -364,8 +364,8 @@ CREATE TABLE Articulo_Sustituto (
     Sustituto_Estado varchar(10) NULL,
     Usuario_Id int NULL,
     Sustituto_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Sustituto_Id),
-    Articulo_Id varchar(255) NULL
+    Articulo_Id varchar(255) NULL,
+    PRIMARY KEY (Emp_Id, Sustituto_Id)
 )
 GO
 CREATE TABLE Articulo_Sustituto_Detalle (
@@ -434,6 +434,7 @@ CREATE TABLE Monedero_Bitacora_Acum (
     TipoDoc_Id int NULL,
     Suc_Id int NULL,
     Caja_Id int NULL,
-    Factura_Id bigint NULL
+    Factura_Id bigint NULL,
+    Bitacora_Fecha datetime NULL
 )
 GO

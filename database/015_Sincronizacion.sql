@@ -37,18 +37,3 @@ CREATE TABLE Bitacora_Conteo_Tablas (
 )
 GO
 
--- The loyalty accumulation log TSincronizacion sends from the branches.
-CREATE TABLE Monedero_Bitacora_Acum (
-    Terminal_Id int NULL,
-    Bitacora_Fecha_Aplicacion datetime NULL,
-    Bitacora_Estado int NULL,
-    Bitacora_Num_Intentos varchar(255) NULL,
-    Bitacora_Id bigint NULL,
-    Emp_Id int NULL,
-    TipoDoc_Id int NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Bitacora_Fecha datetime NULL
-)
-GO

@@ -210,8 +210,6 @@ GO
 CREATE TABLE cxc_Clientes (
     Empresa int NULL,
     ID int NULL,
-    -- The customer number (the CXC_SigContador_LDCOM counter); the code compares it with numeric ids
-    -- (TCXCNotas.Obtener_Cliente_CXC, TCXCCliente.vb:224).
     Numero bigint NULL,
     Saldo_Acreedor float NULL,
     Fecha_UltPago datetime NULL,
@@ -460,6 +458,7 @@ BEGIN
     SELECT Value - 1 AS Valor FROM cxc_Contadores WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
 END
 
+GO
 -- Tables the code of this part (and its 015 facade methods) reads or writes.
 -- TCXCRecibo.5.vb:114
 CREATE TABLE Autorizador_Servicio (
@@ -494,7 +493,39 @@ CREATE TABLE Inv_Guia_Cliente_Encabezado (
     Guia_Estado varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Guia_Id int NULL
+    Guia_Id int NULL,
+    Cliente_Id bigint NULL,
+    Cliente_Nombre varchar(200) NULL,
+    Cliente_Direccion varchar(200) NULL,
+    Cliente_Telefono varchar(200) NULL,
+    Cliente_Ruta int NULL,
+    Guia_Total_Cobro float NULL,
+    Guia_Total_NoCobro float NULL,
+    Guia_Fecha_Crea datetime NULL,
+    Guia_Usuario_Crea int NULL,
+    Guia_Fecha_Modifica datetime NULL,
+    Guia_Usuario_Modifica int NULL,
+    Guia_Fecha_Aplica datetime NULL,
+    Guia_Usuario_Aplica int NULL,
+    Guia_Fecha_Imprime datetime NULL,
+    Guia_Usuario_Imprime int NULL,
+    Guia_Fecha_Liquida datetime NULL,
+    Guia_Usuario_Liquida int NULL,
+    Guia_Total_Peso_Cobro float NULL,
+    Guia_Total_Peso_NoCobro float NULL,
+    Guia_Total_Volumen_Cobro float NULL,
+    Guia_Total_Volumen_NoCobro float NULL,
+    Detalle_Guia_Cliente bigint NULL,
+    Detalle_Id int NULL,
+    Detalle_Bulto_General float NULL,
+    Detalle_Bulto_Fragil float NULL,
+    Camion_Id int NULL,
+    Chofer_Id int NULL,
+    Guia_Fecha_Salida datetime NULL,
+    Guia_Fecha_Ingreso datetime NULL,
+    Guia_Observacion varchar(200) NULL,
+    Guia_Fecha_DesAplica datetime NULL,
+    Guia_Usuario_DesAplica int NULL
 )
 GO
 

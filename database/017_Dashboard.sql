@@ -245,14 +245,3 @@ CREATE TABLE DSB_VentaDiaria (
 )
 GO
 
--- TDashboardData.2.vb:155
-CREATE TABLE Sucursal_Meta (
-    Meta_Monto float NULL,
-    Porc_Merma float NULL,
-    Meta_Dias_Habiles int NULL,
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Periodo datetime NULL,
-    Monto_Ticket_Promedio float NULL
-)
-GO

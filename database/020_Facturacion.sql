@@ -311,7 +311,16 @@ CREATE TABLE Caja_Cierre (
     Rol_Id int NULL,
     Vendedor_Id int NULL,
     Programa_Id int NULL,
-    Cierre_Recibo_CxC float NULL
+    Cierre_Recibo_CxC float NULL,
+    TipoDoc_id int NULL,
+    SubDoc_id int NULL,
+    Factura_Articulos float NULL,
+    Factura_Exento float NULL,
+    Factura_Impuesto float NULL,
+    Factura_Servicio_Exento varchar(200) NULL,
+    Factura_Servicio_Gravado varchar(200) NULL,
+    Factura_Total float NULL,
+    ListaP_Id int NULL
 )
 GO
 
@@ -384,7 +393,22 @@ CREATE TABLE Caja_Cierre_Faltante (
     Caja_Faltante_Aplicar float NULL,
     Caja_Faltante_Aplicado bit NULL,
     Asiento_Id int NULL,
-    Caja_Faltante_Fecha datetime NULL
+    Caja_Faltante_Fecha datetime NULL,
+    Retiro_id int NULL,
+    Retiro_Fecha datetime NULL,
+    Retiro_Usuario_Autoriza int NULL,
+    Retiro_Efectivo float NULL,
+    Retiro_FondoCaja float NULL,
+    Retiro_Cheque float NULL,
+    Retiro_Tarjeta float NULL,
+    Retiro_Monedero float NULL,
+    Retiro_Cupon float NULL,
+    Retiro_NotaCredito float NULL,
+    Retiro_Estado varchar(200) NULL,
+    Deposito_id int NULL,
+    Retiro_MonedaExt float NULL,
+    Retiro_Tipo varchar(200) NULL,
+    TipoGasto_Id int NULL
 )
 GO
 
@@ -421,7 +445,20 @@ CREATE TABLE Caja_Cierre_Retiro_cheques (
     Cierre_id int NULL,
     Retiro_id int NULL,
     Cheque_id int NULL,
-    Cheque_Monto float NULL
+    Cheque_Monto float NULL,
+    Usuario_Nombre varchar(200) NULL,
+    Usuario_Id int NULL,
+    Moneda_Monto float NULL,
+    Retiro_Estado varchar(200) NULL,
+    Moneda_Cambio varchar(200) NULL,
+    Moneda_id int NULL,
+    Deposito_id int NULL,
+    Deposito_NumeroControl varchar(200) NULL,
+    Encargado_Id int NULL,
+    Tarjeta_id int NULL,
+    Tarjeta_Monto float NULL,
+    Autorizador_Id int NULL,
+    Tarjeta_Impuesto float NULL
 )
 GO
 
@@ -736,14 +773,6 @@ CREATE TABLE Comision_Detalle (
 )
 GO
 
--- TPreventa.3.vb:18
-CREATE TABLE Contador_Sucursal (
-    Valor int NULL,
-    Nombre varchar(255) NULL,
-    Suc_id smallint NULL,
-    Emp_id smallint NULL
-)
-GO
 
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
@@ -759,77 +788,11 @@ CREATE TABLE Denominacion (
 )
 GO
 
--- TFacturaLinea.11.vb:100 (first seen in 025)
-CREATE TABLE Descuento_Venta (
-    Descuento_Global bit NULL,
-    Descuento_Id int NULL,
-    Tipo_id int NULL,
-    Descuento_Nombre float NULL,
-    Descuento_Aplica_Cliente float NULL,
-    Descuento_Precio_Default float NULL,
-    Descuento_Precio float NULL,
-    Descuento_Aplica_Tipo_Cliente float NULL,
-    Descuento_Aplica_Marca_Comercial float NULL,
-    Emp_id smallint NULL,
-    Descuento_Aplica_Express float NULL,
-    Descuento_Aplica_Automatico float NULL,
-    Descuento_Aplica_Pago_Tarjeta float NULL,
-    Descuento_Fecha_inicio datetime NULL,
-    Descuento_Fecha_Final datetime NULL,
-    Descuento_Hora_Inicio datetime NULL,
-    Descuento_Hora_Final datetime NULL,
-    Descuento_Dia float NULL,
-    Descuento_Monto_Credito float NULL,
-    Descuento_Monto float NULL,
-    Articulo_Activo_Venta bit NULL
-)
-GO
 
--- TFacturaLinea.11.vb:114 (first seen in 025)
-CREATE TABLE Descuento_Venta_Articulo (
-    Emp_id smallint NULL,
-    Descuento_ID int NULL,
-    Articulo_id varchar(255) NULL
-)
-GO
 
--- TFacturaLinea.11.vb:127 (first seen in 013)
-CREATE TABLE Descuento_Venta_Articulo_Excluido (
-    Emp_Id smallint NULL,
-    Descuento_Id int NULL,
-    Articulo_Id varchar(255) NULL
-)
-GO
 
--- TFacturaLinea.11.vb:164 (first seen in 025)
-CREATE TABLE Descuento_Venta_Categoria (
-    Emp_id smallint NULL,
-    Descuento_ID int NULL,
-    Categoria_id int NULL,
-    SubCategoria_Id int NULL,
-    SubCategoria2_Id int NULL,
-    SubCategoria3_Id int NULL,
-    SubCategoria4_Id int NULL,
-    Porcentaje_Credito float NULL,
-    Porcentaje_Contado float NULL
-)
-GO
 
--- TFacturaLinea.12.vb:114 (first seen in 013)
-CREATE TABLE Descuento_Venta_Cliente (
-    Cliente_Id varchar(255) NULL,
-    Emp_Id smallint NULL,
-    Descuento_Id int NULL
-)
-GO
 
--- TFacturaLinea.11.vb:220 (first seen in 025)
-CREATE TABLE Descuento_Venta_Departamento (
-    Emp_id smallint NULL,
-    Descuento_ID int NULL,
-    Depto_id int NULL
-)
-GO
 
 -- TFacturaLinea.12.vb:167
 CREATE TABLE Descuento_Venta_Marca_Comercial (
@@ -839,23 +802,7 @@ CREATE TABLE Descuento_Venta_Marca_Comercial (
 )
 GO
 
--- TFacturaLinea.11.vb:272 (first seen in 025)
-CREATE TABLE Descuento_Venta_Proveedor (
-    Emp_Id smallint NULL,
-    Descuento_Id int NULL,
-    Prov_id bigint NULL,
-    Articulo_Activo_Venta bit NULL
-)
-GO
 
--- TFacturaLinea.11.vb:110 (first seen in 025)
-CREATE TABLE Descuento_Venta_Sucursal (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Descuento_Id int NULL,
-    Articulo_Activo_Venta bit NULL
-)
-GO
 
 -- TFacturaLinea.11.vb:118
 CREATE TABLE Descuento_Venta_Tarjetas (
@@ -866,20 +813,7 @@ CREATE TABLE Descuento_Venta_Tarjetas (
 )
 GO
 
--- TFacturaLinea.12.vb:135 (first seen in 013)
-CREATE TABLE Descuento_Venta_Tipo_Cliente (
-    Tipo_Cliente_Id int NULL,
-    Emp_Id smallint NULL,
-    Descuento_Id int NULL
-)
-GO
 
--- TEnvioCorreo.vb:499 (first seen in 008)
-CREATE TABLE EsquemaEmail (
-    Email_Parametros varchar(255) NULL,
-    Email_Tipo int NULL
-)
-GO
 
 -- TEnvioCorreo.vb:566
 CREATE TABLE EsquemaEmail_Parametro (
@@ -907,18 +841,6 @@ CREATE TABLE Exp_Cola_Respaldo_Orden (
 )
 GO
 
--- TLealtad.vb:408 (first seen in 015)
-CREATE TABLE Exp_Factura_Express (
-    Emp_Id smallint NULL,
-    TipoDoc_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Caja_Id smallint NULL,
-    Factura_Id int NULL,
-    CC_Id int NULL,
-    Orden_Id int NULL,
-    Cierre_Id int NULL
-)
-GO
 
 -- TFactura.51.vb:254
 CREATE TABLE Exp_Orden_Detalle_Aseguradora (
@@ -1165,7 +1087,14 @@ CREATE TABLE Exp_Regalia_Express (
     Regalia_Id int NULL,
     CC_Id int NULL,
     Orden_Id int NULL,
-    Cierre_Id int NULL
+    Cierre_Id int NULL,
+    Suborden_Mov_Bodega int NULL,
+    Suborden_Mov_Id int NULL,
+    Suborden_Total float NULL,
+    Estatus_Id varchar(200) NULL,
+    Suborden_Fec_Activar datetime NULL,
+    Suborden_Fec_Despacho datetime NULL,
+    Suborden_Fec_Imprime datetime NULL
 )
 GO
 
@@ -1181,7 +1110,17 @@ CREATE TABLE Exp_Suborden_Detalle (
     Detalle_Precio_Unit float NULL,
     Detalle_Precio_Original float NULL,
     PV_Alerta_Id int NULL,
-    Detalle_Interfaz_Autorizacion varchar(255) NULL
+    Detalle_Interfaz_Autorizacion varchar(255) NULL,
+    Suborden_Mov_Bodega int NULL,
+    Suborden_Mov_Id int NULL,
+    Estatus_Id varchar(200) NULL,
+    Suborden_Total int NULL,
+    Suborden_Fec_Activar datetime NULL,
+    Suborden_Fec_Despacho datetime NULL,
+    Suborden_Fec_Imprime datetime NULL,
+    Estatus_Picking varchar(200) NULL,
+    Usuario_Id_Picking int NULL,
+    Suborden_Fec_Picking datetime NULL
 )
 GO
 
@@ -1529,13 +1468,6 @@ CREATE TABLE Fas_Cola_Documento (
 )
 GO
 
--- TFacturaLinea.14.vb:58 (first seen in 008)
-CREATE TABLE Impuesto_Articulo (
-    Emp_id smallint NULL,
-    Articulo_id varchar(255) NULL,
-    Impuesto_id int NULL
-)
-GO
 
 -- TFacturaLinea.2.vb:55
 CREATE TABLE Impuesto_Exento_Cliente (
@@ -1553,20 +1485,6 @@ CREATE TABLE Impuesto_Exento_Tipo_Cliente (
 )
 GO
 
--- TDevolucion.3.vb:134 (first seen in 008)
-CREATE TABLE Impuesto_Sucursal (
-    Emp_id smallint NULL,
-    Impuesto_Id int NULL,
-    Suc_Id smallint NULL,
-    Impuesto_Aplica_Venta bit NULL,
-    Impuesto_Porcentaje float NULL,
-    TipoDoc_id smallint NULL,
-    Caja_id smallint NULL,
-    Factura_id int NULL,
-    Articulo_Id varchar(255) NULL,
-    Total float NULL
-)
-GO
 
 -- TInterfaz_Webtoken.vb:31
 CREATE TABLE Interfaz_Webtoken (
@@ -1652,19 +1570,6 @@ CREATE TABLE Marca_Comercial (
 )
 GO
 
--- TFactura.Monedero.vb:35 (first seen in 015)
-CREATE TABLE Monedero_Bitacora_Acum (
-    Bitacora_Id bigint NULL,
-    Emp_Id int NULL,
-    TipoDoc_Id smallint NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Bitacora_Fecha datetime NULL,
-    Bitacora_Estado int NULL,
-    Bitacora_Num_Intentos int NULL
-)
-GO
 
 -- TFacturaLinea.15.vb:168
 CREATE TABLE Monedero_Plan_Articulo_Excluido (
@@ -1945,24 +1850,7 @@ CREATE TABLE PV_Bonificacion_Detalle (
 )
 GO
 
--- TFactura.29.vb:120 (first seen in 013)
-CREATE TABLE PV_Lista_Precios_Clientes (
-    Emp_Id smallint NULL,
-    ListaP_Id int NULL,
-    Cliente_Id varchar(255) NULL
-)
-GO
 
--- TFacturaLinea.2.vb:375 (first seen in 012)
-CREATE TABLE Pv_Prefactura_Web (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Usuario_Id varchar(255) NULL,
-    Cliente_Id varchar(255) NULL,
-    Fecha_Actualizacion datetime NULL,
-    Articulo_Id varchar(255) NULL
-)
-GO
 
 -- TBarra_Opcion.vb:288
 CREATE TABLE PV_Preventa_Barra_Opcion (
@@ -2171,7 +2059,12 @@ CREATE TABLE PV_Preventa_Detalle_Serie (
     Detalle_Fecha datetime NULL,
     Detalle_DiasGarantia int NULL,
     Detalle_Devuelto float NULL,
-    Detalle_Fecha_Dev datetime NULL
+    Detalle_Fecha_Dev datetime NULL,
+    Impuesto_Id int NULL,
+    Servicio_Id varchar(200) NULL,
+    SI_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Impuesto_Nombre varchar(200) NULL
 )
 GO
 
@@ -2184,7 +2077,27 @@ CREATE TABLE PV_Preventa_Detalle_Servicio (
     Servicio_id int NULL,
     Detalle_Monto float NULL,
     Detalle_Impuesto float NULL,
-    Detalle_Total float NULL
+    Detalle_Total float NULL,
+    Caja_Id int NULL,
+    Recibo_Id int NULL,
+    Pago_Id int NULL,
+    Pago_Numero varchar(200) NULL,
+    Pago_Fecha datetime NULL,
+    Pago_Descripcion varchar(200) NULL,
+    Banco_Id int NULL,
+    Pago_Total float NULL,
+    Pago_Total_Moneda money NULL,
+    Pago_Total_Tipo_Cambio money NULL,
+    Moneda_Id int NULL,
+    Tipo_Id int NULL,
+    Pago_Aprovacion varchar(200) NULL,
+    MonederoTarj_Id varchar(200) NULL,
+    Tarjeta_id int NULL,
+    Pago_Suc_Ref int NULL,
+    Pago_Caj_Ref int NULL,
+    Pago_Fac_Ref int NULL,
+    Cierre_Id int NULL,
+    Autorizador_Id int NULL
 )
 GO
 
@@ -2291,7 +2204,20 @@ CREATE TABLE Regalia_Detalle (
     Detalle_Precio_Unitario float NULL,
     Detalle_Interfaz_Autorizacion varchar(255) NULL,
     Detalle_Impuesto_Porc float NULL,
-    Detalle_Total float NULL
+    Detalle_Total float NULL,
+    Tarjeta_Nombre varchar(200) NULL,
+    Tarjeta_Id int NULL,
+    Tarjeta_Activa bit NULL,
+    Tarjeta_Fec_Actualizacion datetime NULL,
+    Codigo_Interfaz varchar(200) NULL,
+    Tarjeta_Porcentaje float NULL,
+    Articulo_Nombre varchar(200) NULL,
+    Prov_Id int NULL,
+    Prov_Nombre varchar(200) NULL,
+    Categoria_Id int NULL,
+    Categoria_Nombre varchar(200) NULL,
+    Depto_Id int NULL,
+    Depto_Nombre varchar(200) NULL
 )
 GO
 
@@ -2628,7 +2554,13 @@ CREATE TABLE Ticket_Detalle_Laboratorio_Descuento (
     Factura_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id varchar(255) NULL,
+    Servicio_id int NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL
 )
 GO
 
@@ -2662,7 +2594,13 @@ CREATE TABLE Ticket_Detalle_Promocion (
     Promocion_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Precio float NULL,
-    Promocion_Cantidad float NULL
+    Promocion_Cantidad float NULL,
+    Unidad_Id int NULL,
+    Unidad_Nombre varchar(200) NULL,
+    Unidad_Tipo varchar(200) NULL,
+    Unidad_Default bit NULL,
+    Unidad_Simbolo varchar(200) NULL,
+    Unidad_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -2775,13 +2713,6 @@ CREATE TABLE Tipo_Gasto_X_Sucursal_Acumulado (
 )
 GO
 
--- TDashboardData.4.vb:340 (first seen in 025)
-CREATE TABLE Tipo_Mov_Inventario (
-    Emp_Id smallint NULL,
-    Tipo_Id int NULL,
-    Tipo_Mov_Merma varchar(255) NULL
-)
-GO
 
 -- TPreventa.10.vb:24 (first seen in 025)
 CREATE TABLE Unidad (

@@ -122,7 +122,6 @@ CREATE TABLE Factura_Encabezado (
     Factura_FP_Apartado float NULL,
     Factura_Cedi bit NULL,
     Articulo_id varchar(255) NULL,
-    Tipo_Id int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -143,10 +142,6 @@ CREATE TABLE Factura_Encabezado (
     Factura_Folio_Electronico varchar(50) NOT NULL DEFAULT '',
     Factura_Clave_Numerica varchar(50) NOT NULL DEFAULT '',
     Factura_FE_IdOrigen bigint NULL,
-    Factura_Exento_Bruto float NULL,
-    Factura_Gravado_Bruto float NULL,
-    Factura_Descuento float NULL,
-    Factura_Impuesto float NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id)
 )
 GO

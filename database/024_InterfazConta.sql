@@ -33,8 +33,6 @@ CREATE TABLE SAP_Catalogo (
     ID varchar(255) NULL,
     Emp_id bigint NULL,
     Cadena_id int NULL,
-    -- TCatalogoConta.Insert_SAP writes no Estado while every SAP list and lookup asks for
-    -- Estado = 1 (the bulk load writes 1): a new account is active.
     Estado bit NULL DEFAULT 1,
     Fecha_Actualizacion datetime NULL
 )

@@ -44,6 +44,7 @@ CREATE FUNCTION dbo.FN_Tabla_Bodega(@Lista varchar(max)) RETURNS TABLE AS RETURN
            CAST(SUBSTRING(value, CHARINDEX(',', value) + 1, 20) AS int) AS Bod_Id
     FROM STRING_SPLIT(@Lista, '|') WHERE value <> ''
 )
+GO
 -- Report procedures (029_WELVAVEXReportes; Rep_Ventas_x_Sucursal_Detallado_Tesoreria is 011's). Each
 -- takes the parameters in the order its report class passes them. Lists (branches, warehouses,
 -- articles...) come as one comma string; article codes may come quoted. Sales read the posted

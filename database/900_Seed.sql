@@ -20,8 +20,8 @@ INSERT INTO Zona (Emp_Id, Zona_Id, Zona_Nombre) VALUES (1, 1, 'Zona 1')
 GO
 INSERT INTO Tipo_Sucursal (Emp_Id, TipoSucursal_Id, TipoSucursal_Nombre) VALUES (1, 1, 'Tienda')
 GO
-INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
-VALUES (1, 1, 'Sucursal 1', 1, 1, 1, 1, 1, 1, 1, 0)
+INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_Direccion, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
+VALUES (1, 1, 'Sucursal 1', 'Centro', 1, 1, 1, 1, 1, 1, 1, 0)
 GO
 INSERT INTO Seg_Rol (Rol_Id, Rol_Nombre, Rol_Padre, Rol_Nivel, Rol_Porc_Cambio_Precio, Rol_Ver_Todas_Sucursal_Rep, Usuario_Id_Crea, Usuario_Id_Actualiza, Rol_Fec_Creacion, Rol_Fec_Actualizacion)
 VALUES (1, 'Administrador', 0, 0, 0, 1, 1, 1, '2024-01-01', '2024-01-01')
@@ -284,8 +284,8 @@ INSERT INTO Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor, Parametro_Fec_
 GO
 -- Branch 1 of company 7015, and the invoice sub-document its tills take when the branch does not
 -- issue e-invoices (ParametroSucursal_Save sets it on the branch's tills).
-INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
-VALUES (7015, 1, 'Sucursal 7015', 1, 1, 1, 1, 1, 1, 1, 0)
+INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_Direccion, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
+VALUES (7015, 1, 'Sucursal 7015', 'Centro', 1, 1, 1, 1, 1, 1, 1, 0)
 GO
 INSERT INTO SubDocumento_Tipo_Consecutivo (SubDoc_Tipo_Consecutivo, SubDoc_Tipo_Es_Sucursal_FE) VALUES ('NA', 0)
 GO

@@ -295,6 +295,7 @@ sealed partial class Session(TcpClient client)
             try { Statement(statement, w, doneToken); }
             catch (Exception e)
             {
+                if (tds == null) Console.Error.WriteLine("in: " + Translator.Text(statement));
                 Error(w, e);
                 Tds.WriteDone(w, doneToken, 0x02 | 0x01, 0);
                 return;
