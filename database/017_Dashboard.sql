@@ -245,3 +245,27 @@ CREATE TABLE DSB_VentaDiaria (
 )
 GO
 
+GO
+-- The dashboard summaries as TDashboardData's LoadAll*Dashboard read them: every row, or per branch its
+-- generation date.
+CREATE PROCEDURE dbo.gsp_dashboard_LoadVentasDashboard_detbug AS
+SELECT * FROM DSB_Venta
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadFechasVentasDashboard_detbug AS
+SELECT DISTINCT Emp_Id, Suc_Id, Venta_Fecha_Generacion FROM DSB_Venta
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadMetasDashboard_detbug AS
+SELECT * FROM DSB_Meta
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadFechasMetasDashboard_detbug AS
+SELECT DISTINCT Emp_Id, Suc_Id, Meta_Fecha_Generacion FROM DSB_Meta
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadMermasDashboard_detbug AS
+SELECT * FROM DSB_Merma
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadFechasMermasDashboard_detbug AS
+SELECT DISTINCT Emp_Id, Suc_Id, Merma_Fecha_Generacion FROM DSB_Merma
+GO
+CREATE PROCEDURE dbo.gsp_dashboard_LoadTicketPromedioDashboard_detbug AS
+SELECT * FROM DSB_TicketPromedio
+GO
