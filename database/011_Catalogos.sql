@@ -22,6 +22,8 @@ GO
 -- Articulo_Variable and Articulo_Variable_Conjunto without a null check and Insert writes none of
 -- them, so they carry defaults.
 CREATE TABLE Articulo (
+    Suc_Id smallint NULL,
+    Articulo_Limite_Cantidad_Eco float NULL,
     Articulo_Compuesto bit NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
@@ -144,10 +146,9 @@ CREATE TABLE Articulo (
     Articulo_Variable bit NOT NULL DEFAULT 0,
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
-    Articulo_Limite_Cantidad_Eco float NULL,
     Equivalente_Id varchar(255) NULL,
-    Grupo_Obs_ID int NULL
+    Grupo_Obs_ID int NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Articulo_Info (
@@ -238,10 +239,11 @@ CREATE TABLE Articulo_Info (
     Articulo_Precio_Maximo decimal(18,4) NULL,
     Articulo_Precio_Maximo_Publico decimal(18,4) NULL,
     Articulo_Venta_Ecommerce bit NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
     Suc_Id int NULL,
     Suc_Nombre varchar(255) NULL,
-    Sustituto_Tipo varchar(255) NULL
+    Sustituto_Tipo varchar(255) NULL,
+    Articulo_Distribucion_CEDI bit NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Articulo_Equivalente (
@@ -265,6 +267,11 @@ CREATE TABLE Dum14 (
 )
 GO
 CREATE TABLE Parametro (
+    Id int NULL,
+    Valor varchar(255) NULL,
+    IdEmisor int NULL,
+    Descripcion varchar(255) NULL,
+    Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
     Parametro_Nombre varchar(100) NOT NULL,
     Parametro_Valor varchar(max) NULL,
@@ -456,7 +463,88 @@ ALTER TABLE Vendedor ADD Vendedor_Apellido1 varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido2 varchar(255) NULL
 GO
+-- Counters and functions (issue 33)
+-- Contador_Empresa: the counters of CU_Contador_Control, per company and name (VARIACION); Valor is the last
+-- number given.
+CREATE TABLE Contador_Empresa (
+    Emp_Id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_Id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.CU_Contador_Control @Emp_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Contador_Empresa SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Empresa (Emp_Id, Nombre, Valor) VALUES (@Emp_Id, @Nombre, 1)
+    SELECT Valor FROM Contador_Empresa WHERE Emp_Id = @Emp_Id AND Nombre = @Nombre
+END
+GO
+-- Contador_Sucursal: the branch counters (PREVENTA, PEDIDOWEB, ...); Valor is the next number to give, as
+-- 020 TPreventa.ContadorSucursal_Siguiente reads it without taking it.
+CREATE TABLE Contador_Sucursal (
+    Emp_id int NOT NULL,
+    Suc_id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.PV_Contador_Sucursal_Control @Emp_Id int, @Suc_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Contador_Sucursal SET Valor = Valor + 1 WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Sucursal (Emp_id, Suc_id, Nombre, Valor) VALUES (@Emp_Id, @Suc_Id, @Nombre, 2)
+    SELECT Valor - 1 AS Valor FROM Contador_Sucursal WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Nombre = @Nombre
+END
+GO
+-- The branches a role may be given, with their levels, chain, type and zone: all with no parent role (0),
+-- else those whose branch, company and chain its parent holds (as TSucursal.ObtenerSucursalesLocalizacion_x_Rol
+-- by company); Marcada: the role has the branch.
+CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Rol(@Rol_Padre int, @Rol_Id int) RETURNS TABLE AS RETURN (
+    SELECT A.Emp_Id, CAST(A.Emp_Nombre AS varchar(100)) AS Emp_Nombre, B.Nivel1_Id, CAST(B.Nivel1_Nombre AS varchar(100)) AS Nivel1_Nombre, C.Nivel2_Id, CAST(C.Nivel2_Nombre AS varchar(100)) AS Nivel2_Nombre, D.Nivel3_Id, CAST(D.Nivel3_Nombre AS varchar(100)) AS Nivel3_Nombre,
+           E.Suc_Id, CAST(E.Suc_Nombre AS varchar(100)) AS Suc_Nombre, G.Cadena_Id, CAST(G.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre, H.TipoSucursal_Id, CAST(H.TipoSucursal_Nombre AS varchar(100)) AS TipoSucursal_Nombre,
+           I.Zona_Id, CAST(I.Zona_Nombre AS varchar(100)) AS Zona_Nombre, E.Suc_Activo,
+           CAST(CASE WHEN R.Rol_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
+    FROM Sucursal E
+    INNER JOIN Empresa A ON A.Emp_Id = E.Emp_Id
+    INNER JOIN Nivel1 B ON B.Emp_Id = E.Emp_Id AND B.Nivel1_Id = E.Nivel1_Id
+    INNER JOIN Nivel2 C ON C.Emp_Id = E.Emp_Id AND C.Nivel1_Id = E.Nivel1_Id AND C.Nivel2_Id = E.Nivel2_Id
+    INNER JOIN Nivel3 D ON D.Emp_Id = E.Emp_Id AND D.Nivel1_Id = E.Nivel1_Id AND D.Nivel2_Id = E.Nivel2_Id AND D.Nivel3_Id = E.Nivel3_Id
+    INNER JOIN Cadena G ON G.Emp_Id = E.Emp_Id AND G.Cadena_Id = E.Cadena_Id
+    INNER JOIN Tipo_Sucursal H ON H.Emp_Id = E.Emp_Id AND H.TipoSucursal_Id = E.TipoSucursal_Id
+    INNER JOIN Zona I ON I.Emp_Id = E.Emp_Id AND I.Zona_Id = E.Zona_Id
+    LEFT JOIN Seg_Sucursal_x_Rol R ON R.Emp_Id = E.Emp_Id AND R.Suc_Id = E.Suc_Id AND R.Rol_Id = @Rol_Id
+    WHERE E.Suc_Id > 0 AND (@Rol_Padre = 0 OR (
+        EXISTS (SELECT 1 FROM Seg_Sucursal_x_Rol F WHERE F.Emp_Id = E.Emp_Id AND F.Suc_Id = E.Suc_Id AND F.Rol_Id = @Rol_Padre)
+        AND EXISTS (SELECT 1 FROM Seg_Empresa_x_Rol J WHERE J.Emp_Id = E.Emp_Id AND J.Rol_Id = @Rol_Padre)
+        AND EXISTS (SELECT 1 FROM Seg_Cadena_x_Rol K WHERE K.Emp_Id = E.Emp_Id AND K.Cadena_Id = E.Cadena_Id AND K.Rol_Id = @Rol_Padre)))
+)
+GO
+-- The branches of a user's role, with the same columns; Marcada: the user has the branch.
+CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RETURN (
+    SELECT A.Emp_Id, CAST(A.Emp_Nombre AS varchar(100)) AS Emp_Nombre, B.Nivel1_Id, CAST(B.Nivel1_Nombre AS varchar(100)) AS Nivel1_Nombre, C.Nivel2_Id, CAST(C.Nivel2_Nombre AS varchar(100)) AS Nivel2_Nombre, D.Nivel3_Id, CAST(D.Nivel3_Nombre AS varchar(100)) AS Nivel3_Nombre,
+           E.Suc_Id, CAST(E.Suc_Nombre AS varchar(100)) AS Suc_Nombre, G.Cadena_Id, CAST(G.Cadena_Nombre AS varchar(100)) AS Cadena_Nombre, H.TipoSucursal_Id, CAST(H.TipoSucursal_Nombre AS varchar(100)) AS TipoSucursal_Nombre,
+           I.Zona_Id, CAST(I.Zona_Nombre AS varchar(100)) AS Zona_Nombre, E.Suc_Activo,
+           CAST(CASE WHEN X.Usuario_Id IS NULL THEN 0 ELSE 1 END AS bit) AS Marcada
+    FROM Seg_Usuario U
+    INNER JOIN Seg_Sucursal_x_Rol F ON F.Rol_Id = U.Rol_Id
+    INNER JOIN Sucursal E ON E.Emp_Id = F.Emp_Id AND E.Suc_Id = F.Suc_Id
+    INNER JOIN Empresa A ON A.Emp_Id = E.Emp_Id
+    INNER JOIN Nivel1 B ON B.Emp_Id = E.Emp_Id AND B.Nivel1_Id = E.Nivel1_Id
+    INNER JOIN Nivel2 C ON C.Emp_Id = E.Emp_Id AND C.Nivel1_Id = E.Nivel1_Id AND C.Nivel2_Id = E.Nivel2_Id
+    INNER JOIN Nivel3 D ON D.Emp_Id = E.Emp_Id AND D.Nivel1_Id = E.Nivel1_Id AND D.Nivel2_Id = E.Nivel2_Id AND D.Nivel3_Id = E.Nivel3_Id
+    INNER JOIN Cadena G ON G.Emp_Id = E.Emp_Id AND G.Cadena_Id = E.Cadena_Id
+    INNER JOIN Tipo_Sucursal H ON H.Emp_Id = E.Emp_Id AND H.TipoSucursal_Id = E.TipoSucursal_Id
+    INNER JOIN Zona I ON I.Emp_Id = E.Emp_Id AND I.Zona_Id = E.Zona_Id
+    LEFT JOIN Seg_Sucursal_x_Usuario X ON X.Emp_Id = E.Emp_Id AND X.Suc_Id = E.Suc_Id AND X.Usuario_Id = U.Usuario_Id
+    WHERE U.Usuario_Id = @Usuario_Id
+)
 
+GO
 -- Catalogos tables of 011 the catalog classes read and write (columns as the code names them).
 -- 011_WELVAVEXCatalogos/src/TAfiliadoParentesco.vb:44
 CREATE TABLE Afiliado_Parentesco (
@@ -2850,4 +2938,142 @@ BEGIN
     HAVING SUM(ISNULL(B.AxB_Existencia, 0)) > 0 AND (MAX(B.AxB_Fec_Ult_Venta) IS NULL OR MAX(B.AxB_Fec_Ult_Venta) < DATEADD(day, -@Dias, GETDATE()))
     ORDER BY B.Suc_Id, A.Articulo_Id
 END
+GO
+-- Sucursal_Meta: the monthly goals of a branch (TSucursalMeta), read by the dashboard
+-- consolidation (020 TDashboardFacturacion, 017 TDashboardData) by company, branch and Periodo.
+CREATE TABLE Sucursal_Meta (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Periodo varchar(20) NOT NULL,
+    Meta_Monto float NULL,
+    Meta_Dias_Habiles int NULL,
+    Porc_Merma float NULL,
+    Monto_Ticket_Promedio float NULL,
+    Meta_Fecha_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Suc_Id, Periodo)
+)
+GO
+-- Tipo_Mov_Inventario: the inventory movement types (TTipoMovimiento); Tipo_Mov_Merma marks
+-- those the dashboard counts as shrinkage.
+CREATE TABLE Tipo_Mov_Inventario (
+    Emp_Id int NOT NULL,
+    Tipo_Id int NOT NULL,
+    Tipo_Nombre varchar(100) NULL,
+    Tipo_Estadistica bit NULL,
+    Tipo_Tipo_Movimiento int NULL,
+    Tipo_InterBodega bit NULL,
+    Tipo_Suma_Inventario bit NULL,
+    Tipo_Fec_Actualizacion datetime NULL,
+    Tipo_Mov_Merma bit NULL,
+    Tipo_Activo bit NULL,
+    PRIMARY KEY (Emp_Id, Tipo_Id)
+)
+GO
+CREATE TABLE Tipo_Articulo (
+    Emp_Id int NOT NULL,
+    Tipo_Articulo_Id int NOT NULL,
+    Tipo_Articulo_Nombre varchar(255) NULL,
+    Tipo_Articulo_Fec_Actualizacion datetime NULL,
+    PRIMARY KEY (Emp_Id, Tipo_Articulo_Id)
+)
+GO
+CREATE TABLE Descuento_Venta (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Tipo_Id int NULL,
+    Descuento_Nombre varchar(255) NULL,
+    Descuento_Monto float NULL,
+    Descuento_Monto_Credito float NULL,
+    Descuento_Monto_Tarjeta float NULL,
+    Descuento_Precio int NULL,
+    Descuento_Precio_Default bit NULL,
+    Descuento_Fecha_Inicio datetime NULL,
+    Descuento_Fecha_Final datetime NULL,
+    Descuento_Hora_Inicio datetime NULL,
+    Descuento_Hora_Final datetime NULL,
+    Descuento_Dia1 bit NULL,
+    Descuento_Dia2 bit NULL,
+    Descuento_Dia3 bit NULL,
+    Descuento_Dia4 bit NULL,
+    Descuento_Dia5 bit NULL,
+    Descuento_Dia6 bit NULL,
+    Descuento_Dia7 bit NULL,
+    Descuento_Aplica_Express bit NULL,
+    Descuento_Aplica_Automatico bit NULL,
+    Descuento_Aplica_Pago_Tarjeta bit NULL,
+    Descuento_Aplica_Cliente bit NULL,
+    Descuento_Aplica_Tipo_Cliente bit NULL,
+    Descuento_Aplica_Marca_Comercial bit NULL,
+    Descuento_Aplica_Volumen bit NULL,
+    Descuento_Global bit NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Descuento_Dia float NULL,
+    Articulo_Activo_Venta bit NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Sucursal (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL,
+    Articulo_Id varchar(50) NULL,
+    Descuento_Porcentaje float NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Articulo (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Descuento_Porcentaje float NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Categoria_Id int NULL,
+    Porcentaje_Contado float NULL,
+    SubCategoria_Id int NULL,
+    SubCategoria2_Id int NULL,
+    SubCategoria3_Id int NULL,
+    SubCategoria4_Id int NULL,
+    Porcentaje_Credito float NULL,
+    Depto_Id int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Articulo_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Categoria (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Categoria_Id int NOT NULL,
+    SubCategoria_Id int NULL,
+    SubCategoria2_Id int NULL,
+    SubCategoria3_Id int NULL,
+    SubCategoria4_Id int NULL,
+    Porcentaje_Contado float NULL,
+    Porcentaje_Credito float NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Prov_Id int NULL
+)
+GO
+CREATE TABLE Descuento_Venta_Departamento (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Depto_Id int NOT NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    PRIMARY KEY (Emp_Id, Descuento_Id, Depto_Id)
+)
+GO
+CREATE TABLE Descuento_Venta_Proveedor (
+    Emp_Id int NOT NULL,
+    Descuento_Id int NOT NULL,
+    Prov_Id int NOT NULL,
+    Categoria_Id int NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL
+)
 GO

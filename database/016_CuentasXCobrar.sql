@@ -210,8 +210,6 @@ GO
 CREATE TABLE cxc_Clientes (
     Empresa int NULL,
     ID int NULL,
-    -- The customer number (the CXC_SigContador_LDCOM counter); the code compares it with numeric ids
-    -- (TCXCNotas.Obtener_Cliente_CXC, TCXCCliente.vb:224).
     Numero bigint NULL,
     Saldo_Acreedor float NULL,
     Fecha_UltPago datetime NULL,
@@ -352,6 +350,7 @@ CREATE TABLE cxc_Cuotas (
 )
 GO
 CREATE TABLE cxc_tramites (
+    numero varchar(255) NULL,
     Saldo float NULL,
     Estado varchar(255) NULL,
     Empresa int NULL,
@@ -445,5 +444,149 @@ CREATE TABLE Monedas (
     Es_Base bit NULL,
     Fecha_Actualizacion datetime NULL,
     Codigo varchar(255) NULL
+)
+GO
+-- Counters and functions (issue 33)
+-- The next number of a chain's counter in cxc_Contadores (Empresa holds the chain), whose Value is the next
+-- number to give, as TCXCCliente.Obtener_Siguiente_Id / Actualizar_Siguiente_Id keep it.
+CREATE PROCEDURE dbo.CXC_SigContador_LDCOM @Cadena_Id int, @Nombre varchar(255) AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE cxc_Contadores SET Value = Value + 1, Fecha_Actualizacion = GETDATE() WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO cxc_Contadores (Empresa, Nombre, Value, Fecha_Actualizacion) VALUES (@Cadena_Id, @Nombre, 2, GETDATE())
+    SELECT Value - 1 AS Valor FROM cxc_Contadores WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+END
+
+GO
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- TCXCRecibo.5.vb:114
+CREATE TABLE Autorizador_Servicio (
+    Autorizador_Parametrizacion_Cadena varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Autorizador_Terminal varchar(255) NULL,
+    Autorizador_Requiere_WebService bit NULL,
+    Autorizador_Agencia varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.5.vb:24
+CREATE TABLE Autorizador_Servicio_x_Cadena (
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Cadena_Id int NULL,
+    AxC_Terminal varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.10.vb:49
+CREATE TABLE Autorizador_X_Tarjeta (
+    Emp_Id smallint NULL,
+    Tarjeta_Id int NULL,
+    Autorizador_id int NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:205 (first seen in 025)
+CREATE TABLE Inv_Guia_Cliente_Encabezado (
+    Guia_Estado varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL,
+    Cliente_Id bigint NULL,
+    Cliente_Nombre varchar(200) NULL,
+    Cliente_Direccion varchar(200) NULL,
+    Cliente_Telefono varchar(200) NULL,
+    Cliente_Ruta int NULL,
+    Guia_Total_Cobro float NULL,
+    Guia_Total_NoCobro float NULL,
+    Guia_Fecha_Crea datetime NULL,
+    Guia_Usuario_Crea int NULL,
+    Guia_Fecha_Modifica datetime NULL,
+    Guia_Usuario_Modifica int NULL,
+    Guia_Fecha_Aplica datetime NULL,
+    Guia_Usuario_Aplica int NULL,
+    Guia_Fecha_Imprime datetime NULL,
+    Guia_Usuario_Imprime int NULL,
+    Guia_Fecha_Liquida datetime NULL,
+    Guia_Usuario_Liquida int NULL,
+    Guia_Total_Peso_Cobro float NULL,
+    Guia_Total_Peso_NoCobro float NULL,
+    Guia_Total_Volumen_Cobro float NULL,
+    Guia_Total_Volumen_NoCobro float NULL,
+    Detalle_Guia_Cliente bigint NULL,
+    Detalle_Id int NULL,
+    Detalle_Bulto_General float NULL,
+    Detalle_Bulto_Fragil float NULL,
+    Camion_Id int NULL,
+    Chofer_Id int NULL,
+    Guia_Fecha_Salida datetime NULL,
+    Guia_Fecha_Ingreso datetime NULL,
+    Guia_Observacion varchar(200) NULL,
+    Guia_Fecha_DesAplica datetime NULL,
+    Guia_Usuario_DesAplica int NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
+CREATE TABLE Inv_Guia_Transportista_Detalle (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL,
+    Detalle_Guia_Cliente varchar(255) NULL
+)
+GO
+
+-- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
+CREATE TABLE Inv_Guia_Transportista_Encabezado (
+    Emp_Id smallint NULL,
+    Suc_Id smallint NULL,
+    Guia_Id int NULL,
+    Guia_Estado varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.4.vb:215
+CREATE TABLE Servicio_Externo (
+    Servicio_Empresa_Servicio_Nombre varchar(255) NULL,
+    Servicio_Pie_Pagina varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Servicio_Moneda varchar(255) NULL,
+    Servicio_Movimiento varchar(255) NULL,
+    Servicio_Articulo_Id int NULL,
+    Servicio_Nombre varchar(255) NULL,
+    Servicio_Codigo_Externo varchar(255) NULL,
+    Servicio_Empresa_Servicio_Id int NULL,
+    Servicio_Impresion_Especial bit NULL,
+    Servicio_Tipo varchar(255) NULL
+)
+GO
+
+-- TCXCRecibo.5.vb:177
+CREATE TABLE Servicio_Externo_Llave_Consulta (
+    Servicio_Llave_Nombre varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Autorizador_Id int NULL,
+    Servicio_Id int NULL,
+    Servicio_Llave_Id int NULL
+)
+GO
+
+-- TCXCRecibo.4.vb:216
+CREATE TABLE Servicio_Externo_Tipo (
+    Tipo_Nombre varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Tipo_Id int NULL
+)
+GO
+
+-- TCXCMoneda.vb:121
+CREATE TABLE tipo_cambios (
+    Tipo_Cambio float NULL,
+    Fecha datetime NULL,
+    Moneda bigint NULL
 )
 GO
