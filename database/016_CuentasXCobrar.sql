@@ -467,7 +467,32 @@ CREATE TABLE Autorizador_Servicio (
     Autorizador_Id int NULL,
     Autorizador_Terminal varchar(255) NULL,
     Autorizador_Requiere_WebService bit NULL,
-    Autorizador_Agencia varchar(255) NULL
+    Autorizador_Agencia varchar(255) NULL,
+    Autorizador_Activa_Confirmacion_Recargas bit NULL,
+    Autorizador_Actualiza_Llaves int NULL,
+    Autorizador_Banco int NULL,
+    Autorizador_Canal varchar(255) NULL,
+    Autorizador_Clave varchar(255) NULL,
+    Autorizador_CodigoInterno varchar(255) NULL,
+    Autorizador_Codigo_Interfaz varchar(255) NULL,
+    Autorizador_Conciliacion_Archivo bit NULL,
+    Autorizador_Estado varchar(255) NULL,
+    Autorizador_FTP_Clave varchar(255) NULL,
+    Autorizador_FTP_Directorio varchar(255) NULL,
+    Autorizador_FTP_URL varchar(255) NULL,
+    Autorizador_FTP_Usuario varchar(255) NULL,
+    Autorizador_Fec_Actualizacion datetime NULL,
+    Autorizador_Intentos_TimeOut int NULL,
+    Autorizador_Llave varchar(255) NULL,
+    Autorizador_Nombre varchar(255) NULL,
+    Autorizador_Nombre_Archivo varchar(255) NULL,
+    Autorizador_Permite_Consulta_saldo bit NULL,
+    Autorizador_Requiere_Confirmacion int NULL,
+    Autorizador_TimeOut int NULL,
+    Autorizador_URL varchar(255) NULL,
+    Autorizador_URL_Paquetes varchar(255) NULL,
+    Autorizador_Usuario varchar(255) NULL,
+    Usuario_Id int NULL
 )
 GO
 
@@ -476,7 +501,19 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
-    AxC_Terminal varchar(255) NULL
+    AxC_Terminal varchar(255) NULL,
+    AXC_Intentos_TimeOut int NULL,
+    AXC_TimeOut int NULL,
+    AxC_Activa_Confirmacion_Recargas bit NULL,
+    AxC_Activo bit NULL,
+    AxC_Agencia int NULL,
+    AxC_Banco int NULL,
+    AxC_Canal varchar(255) NULL,
+    AxC_Clave varchar(255) NULL,
+    AxC_Fec_Actualizacion datetime NULL,
+    AxC_URL varchar(255) NULL,
+    AxC_URL_Paquetes varchar(255) NULL,
+    AxC_Usuario varchar(255) NULL
 )
 GO
 
@@ -484,7 +521,14 @@ GO
 CREATE TABLE Autorizador_X_Tarjeta (
     Emp_Id smallint NULL,
     Tarjeta_Id int NULL,
-    Autorizador_id int NULL
+    Autorizador_id int NULL,
+    AxT_Comision decimal(18,4) NULL,
+    AxT_Fec_Actualizacion datetime NULL,
+    AxT_IVAComision varchar(255) NULL,
+    AxT_Orden int NULL,
+    AxT_RetencionIV varchar(255) NULL,
+    AxT_Retension decimal(18,4) NULL,
+    Consecutivo int NULL
 )
 GO
 
@@ -561,7 +605,30 @@ CREATE TABLE Servicio_Externo (
     Servicio_Codigo_Externo varchar(255) NULL,
     Servicio_Empresa_Servicio_Id int NULL,
     Servicio_Impresion_Especial bit NULL,
-    Servicio_Tipo varchar(255) NULL
+    Servicio_Tipo varchar(255) NULL,
+    Imagen_Path varchar(255) NULL,
+    Servicio_Activo bit NULL,
+    Servicio_Activo_Quiosco bit NULL,
+    Servicio_Antiguedad_Cobro bit NULL,
+    Servicio_Etiqueta_Busqueda varchar(255) NULL,
+    Servicio_Fec_Actualizacion datetime NULL,
+    Servicio_Formato_Busqueda varchar(255) NULL,
+    Servicio_Monto float NULL,
+    Servicio_Monto_Maximo float NULL,
+    Servicio_Monto_Minimo float NULL,
+    Servicio_Nombre_Proveedor varchar(255) NULL,
+    Servicio_Paga_Montos_Mayores bit NULL,
+    Servicio_Paga_Montos_Menores bit NULL,
+    Servicio_Pago_App varchar(255) NULL,
+    Servicio_Pago_Cheque bit NULL,
+    Servicio_Pago_Efectivo bit NULL,
+    Servicio_Pago_Extranjera bit NULL,
+    Servicio_Pago_Tarjeta bit NULL,
+    Servicio_Permite_Cobro_Tardio bit NULL,
+    Servicio_Permite_Reversion bit NULL,
+    Servicio_Proveedor_Servicio_Activo bit NULL,
+    Servicio_Tipo_Monto_Permitido int NULL,
+    Servicio_Venta_Paquetes bit NULL
 )
 GO
 
@@ -571,7 +638,8 @@ CREATE TABLE Servicio_Externo_Llave_Consulta (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Servicio_Id int NULL,
-    Servicio_Llave_Id int NULL
+    Servicio_Llave_Id int NULL,
+    Servicio_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -579,7 +647,9 @@ GO
 CREATE TABLE Servicio_Externo_Tipo (
     Tipo_Nombre varchar(255) NULL,
     Emp_Id smallint NULL,
-    Tipo_Id int NULL
+    Tipo_Id int NULL,
+    Tipo_Activo_Quiosco bit NULL,
+    Tipo_Fec_Actualizacion datetime NULL
 )
 GO
 

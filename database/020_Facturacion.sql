@@ -169,7 +169,29 @@ GO
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora (
     Aseguradora_Id int NULL,
-    Emp_Id smallint NULL
+    Emp_Id smallint NULL,
+    Aseguradora_Activa bit NULL,
+    Aseguradora_Acumula_Monedero bit NULL,
+    Aseguradora_Copago_Desc_Financiero bit NULL,
+    Aseguradora_Descuento_Articulo bit NULL,
+    Aseguradora_Descuento_Nota bit NULL,
+    Aseguradora_Digita_Poliza_No_Existe bit NULL,
+    Aseguradora_Fec_Actualizacion datetime NULL,
+    Aseguradora_Formula_Copago int NULL,
+    Aseguradora_Imprime_Copago bit NULL,
+    Aseguradora_Imprime_Ticket bit NULL,
+    Aseguradora_Interfaz_Externa bit NULL,
+    Aseguradora_Nombre varchar(255) NULL,
+    Aseguradora_Nombre_Interfaz varchar(255) NULL,
+    Aseguradora_Password_Interfaz varchar(255) NULL,
+    Aseguradora_Publicacion_Interfaz int NULL,
+    Aseguradora_SubDoc_Defecto bit NULL,
+    Aseguradora_URL_Interfaz varchar(255) NULL,
+    Aseguradora_Usuario_Interfaz varchar(255) NULL,
+    Doc_Id int NULL,
+    GrupoObs_Id int NULL,
+    SubDoc_Id int NULL,
+    Usuario_Id int NULL
 )
 GO
 
@@ -177,7 +199,9 @@ GO
 CREATE TABLE Aseguradora_Articulo (
     Aseguradora_Id int NULL,
     Aseguradora_Articulo_Descuento float NULL,
-    Articulo_Id varchar(255) NULL
+    Articulo_Id varchar(255) NULL,
+    ArticuloAseg_Fec_Actualizacion datetime NULL,
+    Aseguradora_Articulo_Id int NULL
 )
 GO
 
@@ -734,7 +758,12 @@ CREATE TABLE Cliente_Frecuente (
     CF_Punto_Minimo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_Fecha_inicial datetime NULL,
-    CF_Fecha_final datetime NULL
+    CF_Fecha_final datetime NULL,
+    CF_Fec_Actualizacion datetime NULL,
+    CF_Monto_Minimo float NULL,
+    CF_Nombre varchar(255) NULL,
+    CF_Punto_Valor float NULL,
+    CF_Rebajar bit NULL
 )
 GO
 
@@ -743,7 +772,8 @@ CREATE TABLE Cliente_Frecuente_Articulos (
     CF_Tipo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_id int NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    CF_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -751,7 +781,8 @@ GO
 CREATE TABLE Cliente_Frecuente_Sucursal (
     Emp_id smallint NULL,
     CF_id int NULL,
-    Suc_id smallint NULL
+    Suc_id smallint NULL,
+    CF_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -759,7 +790,22 @@ GO
 CREATE TABLE Cliente_Frecuente_Tarjeta (
     Emp_Id smallint NULL,
     CF_id int NULL,
-    CF_Tarjeta_Id varchar(255) NULL
+    CF_Tarjeta_Id varchar(255) NULL,
+    CF_Tarjeta_Apdo varchar(255) NULL,
+    CF_Tarjeta_Cedula varchar(255) NULL,
+    CF_Tarjeta_Celular varchar(255) NULL,
+    CF_Tarjeta_Direccion varchar(255) NULL,
+    CF_Tarjeta_Email varchar(255) NULL,
+    CF_Tarjeta_Estado varchar(255) NULL,
+    CF_Tarjeta_Fax varchar(255) NULL,
+    CF_Tarjeta_Fec_Actualizacion datetime NULL,
+    CF_Tarjeta_Nombre varchar(255) NULL,
+    CF_Tarjeta_Punto_Gl_Canjeado bigint NULL,
+    CF_Tarjeta_Punto_Gl_Ganado bigint NULL,
+    CF_Tarjeta_Punto_Lc_Canjeado bigint NULL,
+    CF_Tarjeta_Punto_Lc_Ganado bigint NULL,
+    CF_Tarjeta_Telefono varchar(255) NULL,
+    Cliente_Id bigint NULL
 )
 GO
 
@@ -769,7 +815,8 @@ CREATE TABLE Comision_Detalle (
     Suc_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
     Comision_Monto float NULL,
-    Comision_Id int NULL
+    Comision_Id int NULL,
+    Comision_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -777,14 +824,17 @@ GO
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
     Afiliado_Saldo float NULL,
-    Convenio_Afiliado_Id int NULL
+    Convenio_Afiliado_Id int NULL,
+    Afiliado_Activo int NULL,
+    Convenio_Id int NULL
 )
 GO
 
 -- TRetiroCaja.vb:1141
 CREATE TABLE Denominacion (
     Denominacion_Id float NULL,
-    Denominacion_Valor float NULL
+    Denominacion_Valor float NULL,
+    Denominacion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -798,7 +848,9 @@ GO
 CREATE TABLE Descuento_Venta_Marca_Comercial (
     Marca_Comercial_Id int NULL,
     Emp_Id smallint NULL,
-    Descuento_Id int NULL
+    Descuento_Id int NULL,
+    Consecutivo int NULL,
+    Descuento_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -809,7 +861,13 @@ CREATE TABLE Descuento_Venta_Tarjetas (
     Tarjeta_Porc_Desc float NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
-    Tarjeta_Id int NULL
+    Tarjeta_Id int NULL,
+    Articulo_ID varchar(255) NULL,
+    Categoria_Id int NULL,
+    Depto_Id int NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Descuento_Porcentaje float NULL,
+    Prov_Id int NULL
 )
 GO
 
@@ -998,7 +1056,7 @@ CREATE TABLE Exp_Orden_Detalle_Laboratorio_Descuento (
     Orden_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1282,7 +1340,7 @@ CREATE TABLE Factura_Detalle_Laboratorio_Descuento (
     Factura_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1295,7 +1353,8 @@ CREATE TABLE Factura_Detalle_Observacion (
     Factura_Id int NULL,
     Observ_Id int NULL,
     FacObs_Valor float NULL,
-    FacObs_Fec_Actualizacion datetime NULL
+    FacObs_Fec_Actualizacion datetime NULL,
+    FacObs_Nombre varchar(255) NULL
 )
 GO
 
@@ -1350,7 +1409,8 @@ CREATE TABLE Factura_Detalle_Serie (
     Detalle_Fecha datetime NULL,
     Detalle_Devuelto float NULL,
     Detalle_Fecha_Dev datetime NULL,
-    Detalle_DiasGarantia int NULL
+    Detalle_DiasGarantia int NULL,
+    Factura_Fecha datetime NULL
 )
 GO
 
@@ -1434,7 +1494,8 @@ GO
 CREATE TABLE Factura_Observacion_Columna (
     Observ_Columna_Id int NULL,
     Observ_Columna_Nombre varchar(255) NULL,
-    Observ_Id int NULL
+    Observ_Id int NULL,
+    Observ_Columna_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1449,7 +1510,9 @@ CREATE TABLE Factura_Observacion_Custom (
     FacObs_Valor float NULL,
     GrupoObs_Tipo varchar(255) NULL,
     Observ_Custom_Nombre varchar(255) NULL,
-    Observ_Custom_Id int NULL
+    Observ_Custom_Id int NULL,
+    Observ_Activo bit NULL,
+    Observ_Custom_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1473,7 +1536,9 @@ GO
 CREATE TABLE Impuesto_Exento_Cliente (
     Emp_id smallint NULL,
     Impuesto_id int NULL,
-    Cliente_id varchar(255) NULL
+    Cliente_id int NULL,
+    Consecutivo int NULL,
+    Impuesto_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1481,7 +1546,9 @@ GO
 CREATE TABLE Impuesto_Exento_Tipo_Cliente (
     Emp_id smallint NULL,
     Impuesto_id int NULL,
-    Tipo_id int NULL
+    Tipo_id int NULL,
+    Consecutivo int NULL,
+    Impuesto_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1505,7 +1572,9 @@ CREATE TABLE Inv_Posicion_Y (
     Suc_Id smallint NULL,
     Bodega_Id int NULL,
     Posicion_X_Id int NULL,
-    Posicion_Y_Id int NULL
+    Posicion_Y_Id int NULL,
+    Impresor_Id int NULL,
+    Posicion_Y_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1517,7 +1586,17 @@ CREATE TABLE Inv_Posicion_Z (
     Bodega_Id int NULL,
     Posicion_X_Id int NULL,
     Posicion_Y_Id int NULL,
-    Posicion_Z_Id int NULL
+    Posicion_Z_Id int NULL,
+    Impresor_Id int NULL,
+    Posicion_Z_Alto float NULL,
+    Posicion_Z_Ancho float NULL,
+    Posicion_Z_Cubicaje float NULL,
+    Posicion_Z_Cubicaje_Ocupado float NULL,
+    Posicion_Z_Fec_Actualizacion datetime NULL,
+    Posicion_Z_Largo float NULL,
+    Posicion_Z_Ocupada bit NULL,
+    Unidad_Id_Longitud int NULL,
+    Unidad_Id_Volumen int NULL
 )
 GO
 
@@ -1541,7 +1620,9 @@ CREATE TABLE Laboratorio_Descuento_Venta (
     Laboratorio_Dia4 bit NULL,
     Laboratorio_Dia5 bit NULL,
     Laboratorio_Dia6 bit NULL,
-    Laboratorio_Dia7 bit NULL
+    Laboratorio_Dia7 bit NULL,
+    Casa_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1549,14 +1630,20 @@ GO
 CREATE TABLE Laboratorio_Descuento_Venta_Articulo (
     Laboratorio_Porcentaje float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Laboratorio_Descuento_Venta_Articulo_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:33
 CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
     Laboratorio_Descuento_Venta_Id int NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL,
+    Aseguradora_Id int NULL,
+    Cadena_Id int NULL,
+    Laboratorio_Descuento_Venta_Cadena_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1566,7 +1653,17 @@ CREATE TABLE Marca_Comercial (
     Suc_Id smallint NULL,
     Articulo_Activo_Venta bit NULL,
     Marca_Comercial_Id int NULL,
-    Promocion_Cupon_Id int NULL
+    Promocion_Cupon_Id int NULL,
+    Marca_Direccion varchar(255) NULL,
+    Marca_Email varchar(255) NULL,
+    Marca_Fec_Actualizacion datetime NULL,
+    Marca_Identificacion varchar(255) NULL,
+    Marca_Logo_Path varchar(255) NULL,
+    Marca_Logo_Pie_Path varchar(255) NULL,
+    Marca_Nombre varchar(255) NULL,
+    Marca_Permiso_DGI varchar(255) NULL,
+    Marca_Razon_Social varchar(255) NULL,
+    Marca_Telefono varchar(255) NULL
 )
 GO
 
@@ -1575,7 +1672,9 @@ GO
 CREATE TABLE Monedero_Plan_Articulo_Excluido (
     Emp_Id smallint NULL,
     Monedero_id int NULL,
-    Articulo_Id varchar(255) NULL
+    Articulo_Id varchar(255) NULL,
+    Consecutivo int NULL,
+    Monedero_Plan_Art_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1584,7 +1683,9 @@ CREATE TABLE Monedero_Plan_Articulos (
     Emp_id smallint NULL,
     Monedero_id int NULL,
     Articulo_id varchar(255) NULL,
-    Monedero_Porcentaje varchar(255) NULL
+    Monedero_Porcentaje float NULL,
+    Monedero_Fec_Actualizacion datetime NULL,
+    Monedero_Plan_Articulos datetime NULL
 )
 GO
 
@@ -1592,12 +1693,14 @@ GO
 CREATE TABLE Monedero_Plan_Categorias (
     Emp_id smallint NULL,
     Monedero_Id int NULL,
-    Monedero_Porcentaje varchar(255) NULL,
+    Monedero_Porcentaje float NULL,
     Categoria_id int NULL,
     SubCategoria_Id int NULL,
     SubCategoria2_Id int NULL,
     SubCategoria3_Id int NULL,
-    SubCategoria4_Id int NULL
+    SubCategoria4_Id int NULL,
+    Consecutivo int NULL,
+    Monedero_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1605,7 +1708,8 @@ GO
 CREATE TABLE Monedero_Plan_Sucursal (
     Emp_id smallint NULL,
     Monedero_id int NULL,
-    Suc_id smallint NULL
+    Suc_id smallint NULL,
+    Monedero_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1627,7 +1731,9 @@ CREATE TABLE Promocion_Cupon (
     Promocion_Dia4 bit NULL,
     Promocion_Dia5 bit NULL,
     Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL
+    Promocion_Dia7 bit NULL,
+    Cliente_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1640,15 +1746,21 @@ CREATE TABLE Promocion_Cupon_Articulo (
     Promocion_Cupon_Piezas_Base varchar(255) NULL,
     Promocion_Cupon_Piezas_Nocobradas varchar(255) NULL,
     Emp_Id smallint NULL,
-    Promocion_Cupon_Id int NULL
+    Promocion_Cupon_Id int NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:215
 CREATE TABLE Promocion_Cupon_Cliente (
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Emp_Id smallint NULL,
-    Promocion_Cupon_Id int NULL
+    Promocion_Cupon_Id int NULL,
+    Aduana_id int NULL,
+    Cliente_Nombre varchar(255) NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1656,7 +1768,8 @@ GO
 CREATE TABLE Promocion_Cupon_Sucursal (
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL,
-    Suc_Id smallint NULL
+    Suc_Id smallint NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1664,7 +1777,8 @@ GO
 CREATE TABLE Promocion_Cupon_Tipo_Cliente (
     Tipo_Cliente_Id int NULL,
     Emp_Id smallint NULL,
-    Promocion_Cupon_Id int NULL
+    Promocion_Cupon_Id int NULL,
+    Consecutivo int NULL
 )
 GO
 
@@ -1678,7 +1792,15 @@ CREATE TABLE Promocion_Diaria (
     Promocion_Fecha_Final datetime NULL,
     Promocion_Hora_Inicio datetime NULL,
     Promocion_Hora_Final datetime NULL,
-    Promocion_Dia varchar(255) NULL
+    Promocion_Dia varchar(255) NULL,
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1686,7 +1808,9 @@ GO
 CREATE TABLE Promocion_Diaria_Sucursal (
     Emp_id smallint NULL,
     Suc_id smallint NULL,
-    Promocion_id int NULL
+    Promocion_id int NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1710,7 +1834,8 @@ CREATE TABLE Promocion_Patrocinador (
     Promocion_Dia4 bit NULL,
     Promocion_Dia5 bit NULL,
     Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL
+    Promocion_Dia7 bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1718,7 +1843,8 @@ GO
 CREATE TABLE Promocion_Patrocinador_Articulo (
     Emp_Id smallint NULL,
     Promocion_Id int NULL,
-    Articulo_Id varchar(255) NULL
+    Articulo_Id varchar(255) NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1726,14 +1852,17 @@ GO
 CREATE TABLE Promocion_Patrocinador_Sucursal (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Promocion_Id int NULL
+    Promocion_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:109
 CREATE TABLE Promocion_Reglamento (
     Promocion_Id int NULL,
-    Emp_id smallint NULL
+    Emp_id smallint NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Orden int NULL
 )
 GO
 
@@ -1752,7 +1881,15 @@ CREATE TABLE Promocion_Volumen (
     Promocion_Fecha_Final datetime NULL,
     Promocion_Hora_Inicio datetime NULL,
     Promocion_Hora_Final datetime NULL,
-    Promocion_Dia varchar(255) NULL
+    Promocion_Dia varchar(255) NULL,
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1760,7 +1897,9 @@ GO
 CREATE TABLE Promocion_Volumen_Articulo (
     Emp_id smallint NULL,
     Promocion_ID int NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1768,7 +1907,9 @@ GO
 CREATE TABLE Promocion_Volumen_Cliente (
     Emp_id smallint NULL,
     Promocion_Id int NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1778,7 +1919,10 @@ CREATE TABLE Promocion_Volumen_Rango (
     Promocion_ID int NULL,
     Rango_Cantidad float NULL,
     Rango_Cantidad_Final float NULL,
-    Rango_Porcentaje float NULL
+    Rango_Porcentaje float NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Rango_Id int NULL
 )
 GO
 
@@ -1786,7 +1930,9 @@ GO
 CREATE TABLE Promocion_Volumen_Sucursal (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Promocion_Id int NULL
+    Promocion_Id int NULL,
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1794,21 +1940,31 @@ GO
 CREATE TABLE Promocion_Volumen_Tipo_Cliente (
     Emp_id smallint NULL,
     Promocion_Id int NULL,
-    Tipo_Cliente_Id int NULL
+    Tipo_Cliente_Id int NULL,
+    Consecutivo int NULL,
+    Promocion_Activo bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:227
 CREATE TABLE PV_Alerta_Articulo (
     PV_Alerta_Id int NULL,
-    Articulo_Id varchar(255) NULL
+    Articulo_Id varchar(255) NULL,
+    Emp_Id int NULL,
+    PV_Alerta_Articulo_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Articulo_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:225
 CREATE TABLE PV_Alerta_Sucursal (
     PV_Alerta_Id int NULL,
-    Sucursal_Id int NULL
+    Sucursal_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Sucursal_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Sucursal_Id int NULL
 )
 GO
 
@@ -1998,7 +2154,7 @@ CREATE TABLE PV_Preventa_Detalle_Laboratorio_Descuento (
     Preventa_Id bigint NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -2148,7 +2304,10 @@ GO
 CREATE TABLE PV_Servicio_Impuesto (
     Emp_Id smallint NULL,
     Servicio_Id int NULL,
-    Impuesto_Id int NULL
+    Impuesto_Id int NULL,
+    Consecutivo int NULL,
+    Impuesto_Nombre varchar(255) NULL,
+    SI_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -2157,7 +2316,9 @@ CREATE TABLE PV_Tipo_Alerta (
     PV_Tipo_Alerta_Id int NULL,
     Emp_Id smallint NULL,
     PV_Tipo_Alerta_Prioridad varchar(255) NULL,
-    PV_Tipo_Alerta_Nombre varchar(255) NULL
+    PV_Tipo_Alerta_Nombre varchar(255) NULL,
+    PV_Tipo_Alerta_Activa bit NULL,
+    PV_Tipo_Alerta_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -2230,7 +2391,7 @@ CREATE TABLE Regalia_Encabezado (
     Regalia_Id int NULL,
     Preventa_Id bigint NULL,
     Bodega_Id int NULL,
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Operacion_id int NULL,
     Cierre_id int NULL,
     Usuario_Id varchar(255) NULL,
@@ -2297,7 +2458,11 @@ GO
 CREATE TABLE Tarjeta (
     Emp_id smallint NULL,
     Tarjeta_id int NULL,
-    Tarjeta_Nombre varchar(255) NULL
+    Tarjeta_Nombre varchar(255) NULL,
+    Codigo_Interfaz varchar(255) NULL,
+    Tarjeta_Activa bit NULL,
+    Tarjeta_Fec_Actualizacion datetime NULL,
+    Tarjeta_Porcentaje float NULL
 )
 GO
 
@@ -2554,7 +2719,7 @@ CREATE TABLE Ticket_Detalle_Laboratorio_Descuento (
     Factura_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Servicio_id int NULL,
     Impuesto_Id int NULL,
     Impuesto_Porc float NULL,
@@ -2697,7 +2862,8 @@ CREATE TABLE Tipo_Gasto_X_Sucursal (
     TGS_MontoMaximo float NULL,
     Emp_Id smallint NULL,
     TipoGasto_Id int NULL,
-    Suc_Id smallint NULL
+    Suc_Id smallint NULL,
+    TGS_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -2718,7 +2884,11 @@ GO
 CREATE TABLE Unidad (
     Unidad_Simbolo varchar(255) NULL,
     Emp_Id smallint NULL,
-    Unidad_Id int NULL
+    Unidad_Id int NULL,
+    Unidad_Default bit NULL,
+    Unidad_Fec_Actualizacion datetime NULL,
+    Unidad_Nombre varchar(255) NULL,
+    Unidad_Tipo int NULL
 )
 GO
 
@@ -2726,6 +2896,7 @@ GO
 CREATE TABLE Video_Programa_x_Sucursal (
     Emp_Id smallint NULL,
     Programa_Id int NULL,
-    Suc_Id smallint NULL
+    Suc_Id smallint NULL,
+    Video_Fec_Actualizacion datetime NULL
 )
 GO
