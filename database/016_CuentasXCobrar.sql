@@ -466,7 +466,7 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
-    AxC_Terminal varchar(255) NULL
+    AxC_Terminal int NULL
 )
 GO
 
@@ -514,7 +514,7 @@ CREATE TABLE Servicio_Externo (
     Servicio_Id int NULL,
     Servicio_Moneda varchar(255) NULL,
     Servicio_Movimiento varchar(255) NULL,
-    Servicio_Articulo_Id int NULL,
+    Servicio_Articulo_Id varchar(50) NULL,
     Servicio_Nombre varchar(255) NULL,
     Servicio_Codigo_Externo varchar(255) NULL,
     Servicio_Empresa_Servicio_Id int NULL,

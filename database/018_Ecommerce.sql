@@ -168,7 +168,7 @@ GO
 -- TEcoArticuloSugerido.vb:101
 CREATE TABLE Eco_Articulo_Sugerido (
     Emp_Id int NULL,
-    Sustituto_Id varchar(255) NULL,
+    Sustituto_Id int NULL,
     Articulo_Id varchar(255) NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Consecutivo bigint NULL
@@ -295,7 +295,7 @@ CREATE TABLE Eco_Gasto_Envio (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Gasto_Nombre float NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     Gasto_Peso_Base_Maximo decimal(18,4) NULL,
     Gasto_Monto_Base_Maximo float NULL,
     Gasto_Monto_Peso_Extra float NULL,
@@ -311,7 +311,7 @@ CREATE TABLE Eco_Gasto_Envio_X_Articulo (
     Gasto_Id int NULL,
     Articulo_id varchar(255) NULL,
     GEXA_Monto float NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     GEXA_Fec_Actualizacion datetime NULL
 )
 GO

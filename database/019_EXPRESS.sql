@@ -121,7 +121,7 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
 GO
 CREATE TABLE Exp_Orden_Encabezado (
     Ubicacion_Id int NULL,
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Zona_Id bigint NULL,
     Orden_Inicio_Registro datetime NULL,
     Orden_Fin_Registro datetime NULL,

@@ -46,13 +46,13 @@ GO
 -- TApartado.vb:949
 CREATE TABLE Apartado_Detalle (
     Detalle_Id int NULL,
-    Articulo_Id varchar(255) NULL,
-    Detalle_Cantidad decimal(18,4) NULL,
-    Emp_Id smallint NULL,
-    TipoDoc_id smallint NULL,
-    Suc_Id smallint NULL,
-    Caja_Id smallint NULL,
-    Factura_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Detalle_Cantidad float NULL,
+    Emp_Id int NULL,
+    TipoDoc_id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
     Consecutivo bigint NULL,
     Bodega_Id int NULL,
     Detalle_Fecha datetime NULL,
@@ -60,12 +60,12 @@ CREATE TABLE Apartado_Detalle (
     Detalle_Costo_Unitario float NULL,
     Detalle_Costo_Unitario_Dolar float NULL,
     Detalle_Tipo_Cambio float NULL,
-    Detalle_Precio_Unitario float NULL,
+    Detalle_Precio_Unitario decimal(18,4) NULL,
     Detalle_Descuento_Monto float NULL,
     Detalle_Descuento_Porc float NULL,
     Detalle_Impuesto_Monto float NULL,
     Detalle_Impuesto_Porc float NULL,
-    Detalle_Puntaje float NULL,
+    Detalle_Puntaje decimal(18,4) NULL,
     Detalle_Total float NULL,
     Detalle_AcumMonedero float NULL,
     Detalle_PorcMonedero float NULL,
@@ -73,7 +73,7 @@ CREATE TABLE Apartado_Detalle (
     Detalle_Tiene_Serie bit NULL,
     Detalle_Gasto_Monto float NULL,
     Detalle_Articulo_Nombre varchar(255) NULL,
-    Detalle_Unidad_Simbolo varchar(255) NULL,
+    Detalle_Unidad_Simbolo varchar(20) NULL,
     Detalle_Peso_Total float NULL,
     Detalle_Precio_Original float NULL
 )
@@ -99,17 +99,17 @@ GO
 
 -- TApartadoEncabezado.5.vb:17
 CREATE TABLE Apartado_Detalle_Impuestos (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Caja_Id smallint NULL,
-    Factura_Id int NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
     Detalle_Id int NULL,
-    Articulo_Id varchar(255) NULL,
+    Articulo_Id varchar(50) NULL,
     Impuesto_Id int NULL,
     Impuesto_Porc float NULL,
     Impuesto_Cant float NULL,
     Impuesto_Precio float NULL,
-    TipoDoc_id smallint NULL,
+    TipoDoc_id int NULL,
     Consecutivo bigint NULL
 )
 GO
@@ -183,120 +183,120 @@ GO
 
 -- TCXCRecibo.11.vb:67 (first seen in 025)
 CREATE TABLE Caja_Cierre (
-    Emp_id smallint NULL,
-    Suc_id smallint NULL,
-    Caja_id smallint NULL,
-    Cierre_id int NULL,
-    Cierre_Estado varchar(255) NULL,
-    Usuario_Id int NULL,
-    Operacion_id int NULL,
+    Emp_id smallint NOT NULL,
+    Suc_id smallint NOT NULL,
+    Caja_id smallint NOT NULL,
+    Cierre_id int NOT NULL,
+    Cierre_Estado varchar(255) NOT NULL DEFAULT '',
+    Usuario_Id int NOT NULL DEFAULT 0,
+    Operacion_id int NOT NULL DEFAULT 0,
     Cierre_Fecha_Apertura datetime NULL,
     Cierre_Fecha_Cierre datetime NULL,
-    Cierre_Monto_Apertura_Efect float NULL,
-    Cierre_Monto_Apertura_Art float NULL,
-    Cierre_Retiro_Monto_Apertura float NULL,
-    Cierre_En_Local varchar(255) NULL,
-    Cierre_FP_Efectivo float NULL,
-    Cierre_FP_Tarjeta float NULL,
-    Cierre_FP_Cheque float NULL,
-    Cierre_FP_Cupon float NULL,
-    Cierre_FP_Monedero float NULL,
-    Cierre_FP_NotaCredito float NULL,
-    Cierre_FP_Puntos float NULL,
-    Cierre_FP_CoPago float NULL,
-    Cierre_Ret_Efectivo float NULL,
-    Cierre_Ret_Tarjeta float NULL,
-    Cierre_Ret_Cheque float NULL,
-    Cierre_Ret_Cupon float NULL,
-    Cierre_Ret_Monedero float NULL,
-    Cierre_Ret_NotaCredito float NULL,
-    Cierre_Devoluciones float NULL,
-    Cierre_Devoluciones_Credito float NULL,
-    Cierre_Devoluciones_Efectivo float NULL,
-    Cierre_Deposito varchar(255) NULL,
-    Cierre_Redondeo float NULL,
-    Cierre_Inicial_TC int NULL,
-    Cierre_Final_TC int NULL,
-    Cierre_Articulos_TC int NULL,
-    Cierre_Exento_TC float NULL,
-    Cierre_Gravado_TC float NULL,
-    Cierre_Descuento_TC float NULL,
-    Cierre_Impuesto_TC float NULL,
-    Cierre_Redondeo_TC float NULL,
-    Cierre_Creditos_TC float NULL,
-    Cierre_Devoluciones_TC float NULL,
-    Cierre_Notas_Credito_TC float NULL,
-    Cierre_No_Creditos_TC int NULL,
-    Cierre_No_Devoluciones_TC int NULL,
-    Cierre_No_Notas_Credito_TC int NULL,
-    Cierre_No_Contados_TC int NULL,
-    Cierre_Articulos_FC int NULL,
-    Cierre_Exento_FC float NULL,
-    Cierre_Gravado_FC float NULL,
-    Cierre_Descuento_FC float NULL,
-    Cierre_Impuesto_FC float NULL,
-    Cierre_Redondeo_FC float NULL,
-    Cierre_Creditos_FC float NULL,
-    Cierre_Devoluciones_FC float NULL,
-    Cierre_Notas_Credito_FC float NULL,
-    Cierre_No_Creditos_FC int NULL,
-    Cierre_No_Devoluciones_FC int NULL,
-    Cierre_No_Notas_Credito_FC int NULL,
-    Cierre_No_Contados_FC int NULL,
-    Cierre_Articulos_CF int NULL,
-    Cierre_Exento_CF float NULL,
-    Cierre_Gravado_CF float NULL,
-    Cierre_Descuento_CF float NULL,
-    Cierre_Impuesto_CF float NULL,
-    Cierre_Redondeo_CF float NULL,
-    Cierre_Creditos_CF float NULL,
-    Cierre_Devoluciones_CF float NULL,
-    Cierre_Notas_Credito_CF float NULL,
-    Cierre_No_Creditos_CF int NULL,
-    Cierre_No_Devoluciones_CF int NULL,
-    Cierre_No_Notas_Credito_CF int NULL,
-    Cierre_No_Contados_CF int NULL,
-    Cierre_Articulos_NC int NULL,
-    Cierre_Exento_NC float NULL,
-    Cierre_Gravado_NC float NULL,
-    Cierre_Descuento_NC float NULL,
-    Cierre_Impuesto_NC float NULL,
-    Cierre_Redondeo_NC float NULL,
-    Cierre_Creditos_NC float NULL,
-    Cierre_Devoluciones_NC float NULL,
-    Cierre_Notas_Credito_NC float NULL,
-    Cierre_No_Creditos_NC int NULL,
-    Cierre_No_Devoluciones_NC int NULL,
-    Cierre_No_Notas_Credito_NC int NULL,
-    Cierre_No_Contados_NC int NULL,
-    Cierre_Articulos_ND int NULL,
-    Cierre_Exento_ND float NULL,
-    Cierre_Gravado_ND float NULL,
-    Cierre_Descuento_ND float NULL,
-    Cierre_Impuesto_ND float NULL,
-    Cierre_Redondeo_ND float NULL,
-    Cierre_Creditos_ND float NULL,
-    Cierre_Devoluciones_ND float NULL,
-    Cierre_Notas_Credito_ND float NULL,
-    Cierre_No_Creditos_ND int NULL,
-    Cierre_No_Devoluciones_ND int NULL,
-    Cierre_No_Notas_Credito_ND int NULL,
-    Cierre_No_Contados_ND int NULL,
-    Cierre_Z_id int NULL,
-    Cierre_Articulos float NULL,
-    Cierre_Costo float NULL,
-    Cierre_Exento float NULL,
-    Cierre_Exento_Bruto float NULL,
-    Cierre_Gravado float NULL,
-    Cierre_Gravado_Bruto float NULL,
-    Cierre_Subtotal float NULL,
-    Cierre_Descuento float NULL,
-    Cierre_Impuesto float NULL,
-    Cierre_Gasto float NULL,
-    Cierre_Servicio float NULL,
-    Cierre_Total_Sin_Redondeo float NULL,
-    Cierre_Total float NULL,
-    Cierre_Retiro float NULL,
+    Cierre_Monto_Apertura_Efect float NOT NULL DEFAULT 0,
+    Cierre_Monto_Apertura_Art float NOT NULL DEFAULT 0,
+    Cierre_Retiro_Monto_Apertura float NOT NULL DEFAULT 0,
+    Cierre_En_Local varchar(255) NOT NULL DEFAULT '',
+    Cierre_FP_Efectivo float NOT NULL DEFAULT 0,
+    Cierre_FP_Tarjeta float NOT NULL DEFAULT 0,
+    Cierre_FP_Cheque float NOT NULL DEFAULT 0,
+    Cierre_FP_Cupon float NOT NULL DEFAULT 0,
+    Cierre_FP_Monedero float NOT NULL DEFAULT 0,
+    Cierre_FP_NotaCredito float NOT NULL DEFAULT 0,
+    Cierre_FP_Puntos float NOT NULL DEFAULT 0,
+    Cierre_FP_CoPago float NOT NULL DEFAULT 0,
+    Cierre_Ret_Efectivo float NOT NULL DEFAULT 0,
+    Cierre_Ret_Tarjeta float NOT NULL DEFAULT 0,
+    Cierre_Ret_Cheque float NOT NULL DEFAULT 0,
+    Cierre_Ret_Cupon float NOT NULL DEFAULT 0,
+    Cierre_Ret_Monedero float NOT NULL DEFAULT 0,
+    Cierre_Ret_NotaCredito float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_Credito float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_Efectivo float NOT NULL DEFAULT 0,
+    Cierre_Deposito varchar(255) NOT NULL DEFAULT '',
+    Cierre_Redondeo float NOT NULL DEFAULT 0,
+    Cierre_Inicial_TC int NOT NULL DEFAULT 0,
+    Cierre_Final_TC int NOT NULL DEFAULT 0,
+    Cierre_Articulos_TC int NOT NULL DEFAULT 0,
+    Cierre_Exento_TC float NOT NULL DEFAULT 0,
+    Cierre_Gravado_TC float NOT NULL DEFAULT 0,
+    Cierre_Descuento_TC float NOT NULL DEFAULT 0,
+    Cierre_Impuesto_TC float NOT NULL DEFAULT 0,
+    Cierre_Redondeo_TC float NOT NULL DEFAULT 0,
+    Cierre_Creditos_TC float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_TC float NOT NULL DEFAULT 0,
+    Cierre_Notas_Credito_TC float NOT NULL DEFAULT 0,
+    Cierre_No_Creditos_TC int NOT NULL DEFAULT 0,
+    Cierre_No_Devoluciones_TC int NOT NULL DEFAULT 0,
+    Cierre_No_Notas_Credito_TC int NOT NULL DEFAULT 0,
+    Cierre_No_Contados_TC int NOT NULL DEFAULT 0,
+    Cierre_Articulos_FC int NOT NULL DEFAULT 0,
+    Cierre_Exento_FC float NOT NULL DEFAULT 0,
+    Cierre_Gravado_FC float NOT NULL DEFAULT 0,
+    Cierre_Descuento_FC float NOT NULL DEFAULT 0,
+    Cierre_Impuesto_FC float NOT NULL DEFAULT 0,
+    Cierre_Redondeo_FC float NOT NULL DEFAULT 0,
+    Cierre_Creditos_FC float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_FC float NOT NULL DEFAULT 0,
+    Cierre_Notas_Credito_FC float NOT NULL DEFAULT 0,
+    Cierre_No_Creditos_FC int NOT NULL DEFAULT 0,
+    Cierre_No_Devoluciones_FC int NOT NULL DEFAULT 0,
+    Cierre_No_Notas_Credito_FC int NOT NULL DEFAULT 0,
+    Cierre_No_Contados_FC int NOT NULL DEFAULT 0,
+    Cierre_Articulos_CF int NOT NULL DEFAULT 0,
+    Cierre_Exento_CF float NOT NULL DEFAULT 0,
+    Cierre_Gravado_CF float NOT NULL DEFAULT 0,
+    Cierre_Descuento_CF float NOT NULL DEFAULT 0,
+    Cierre_Impuesto_CF float NOT NULL DEFAULT 0,
+    Cierre_Redondeo_CF float NOT NULL DEFAULT 0,
+    Cierre_Creditos_CF float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_CF float NOT NULL DEFAULT 0,
+    Cierre_Notas_Credito_CF float NOT NULL DEFAULT 0,
+    Cierre_No_Creditos_CF int NOT NULL DEFAULT 0,
+    Cierre_No_Devoluciones_CF int NOT NULL DEFAULT 0,
+    Cierre_No_Notas_Credito_CF int NOT NULL DEFAULT 0,
+    Cierre_No_Contados_CF int NOT NULL DEFAULT 0,
+    Cierre_Articulos_NC int NOT NULL DEFAULT 0,
+    Cierre_Exento_NC float NOT NULL DEFAULT 0,
+    Cierre_Gravado_NC float NOT NULL DEFAULT 0,
+    Cierre_Descuento_NC float NOT NULL DEFAULT 0,
+    Cierre_Impuesto_NC float NOT NULL DEFAULT 0,
+    Cierre_Redondeo_NC float NOT NULL DEFAULT 0,
+    Cierre_Creditos_NC float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_NC float NOT NULL DEFAULT 0,
+    Cierre_Notas_Credito_NC float NOT NULL DEFAULT 0,
+    Cierre_No_Creditos_NC int NOT NULL DEFAULT 0,
+    Cierre_No_Devoluciones_NC int NOT NULL DEFAULT 0,
+    Cierre_No_Notas_Credito_NC int NOT NULL DEFAULT 0,
+    Cierre_No_Contados_NC int NOT NULL DEFAULT 0,
+    Cierre_Articulos_ND int NOT NULL DEFAULT 0,
+    Cierre_Exento_ND float NOT NULL DEFAULT 0,
+    Cierre_Gravado_ND float NOT NULL DEFAULT 0,
+    Cierre_Descuento_ND float NOT NULL DEFAULT 0,
+    Cierre_Impuesto_ND float NOT NULL DEFAULT 0,
+    Cierre_Redondeo_ND float NOT NULL DEFAULT 0,
+    Cierre_Creditos_ND float NOT NULL DEFAULT 0,
+    Cierre_Devoluciones_ND float NOT NULL DEFAULT 0,
+    Cierre_Notas_Credito_ND float NOT NULL DEFAULT 0,
+    Cierre_No_Creditos_ND int NOT NULL DEFAULT 0,
+    Cierre_No_Devoluciones_ND int NOT NULL DEFAULT 0,
+    Cierre_No_Notas_Credito_ND int NOT NULL DEFAULT 0,
+    Cierre_No_Contados_ND int NOT NULL DEFAULT 0,
+    Cierre_Z_id int NOT NULL DEFAULT 0,
+    Cierre_Articulos float NOT NULL DEFAULT 0,
+    Cierre_Costo float NOT NULL DEFAULT 0,
+    Cierre_Exento float NOT NULL DEFAULT 0,
+    Cierre_Exento_Bruto float NOT NULL DEFAULT 0,
+    Cierre_Gravado float NOT NULL DEFAULT 0,
+    Cierre_Gravado_Bruto float NOT NULL DEFAULT 0,
+    Cierre_Subtotal float NOT NULL DEFAULT 0,
+    Cierre_Descuento float NOT NULL DEFAULT 0,
+    Cierre_Impuesto float NOT NULL DEFAULT 0,
+    Cierre_Gasto float NOT NULL DEFAULT 0,
+    Cierre_Servicio float NOT NULL DEFAULT 0,
+    Cierre_Total_Sin_Redondeo float NOT NULL DEFAULT 0,
+    Cierre_Total float NOT NULL DEFAULT 0,
+    Cierre_Retiro float NOT NULL DEFAULT 0,
     Descuento_Id int NULL,
     Descuento_Fecha_Final datetime NULL,
     Marca_Comercial_Id int NULL,
@@ -311,7 +311,8 @@ CREATE TABLE Caja_Cierre (
     Rol_Id int NULL,
     Vendedor_Id int NULL,
     Programa_Id int NULL,
-    Cierre_Recibo_CxC float NULL
+    Cierre_Recibo_CxC float NOT NULL DEFAULT 0,
+    PRIMARY KEY (Emp_id, Suc_id, Caja_id, Cierre_id)
 )
 GO
 
@@ -366,7 +367,7 @@ CREATE TABLE Caja_Cierre_Detalle (
     Tipo_Forma_Pago varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Usuario_ID varchar(255) NULL,
+    Usuario_ID int NULL,
     Cierre_ID int NULL
 )
 GO
@@ -378,7 +379,7 @@ CREATE TABLE Caja_Cierre_Faltante (
     Caja_id smallint NULL,
     Operacion_Id int NULL,
     Cierre_id int NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     Caja_Faltante float NULL,
     Caja_Faltante_Permitido float NULL,
     Caja_Faltante_Aplicar float NULL,
@@ -486,17 +487,17 @@ GO
 
 -- TOperacionCaja.6.vb:181
 CREATE TABLE Caja_Cierre_Z (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Caja_Id smallint NULL,
-    Cierre_id int NULL,
+    Emp_Id smallint NOT NULL,
+    Suc_Id smallint NOT NULL,
+    Caja_Id smallint NOT NULL,
+    Cierre_id int NOT NULL,
     Cierre_Anio int NULL,
     Cierre_Mes int NULL,
     Cierre_Dia int NULL,
     Cierre_Fecha datetime NULL,
-    Usuario_Id varchar(255) NULL,
-    Cierre_Tiquete_Inicial varchar(255) NULL,
-    Cierre_Tiquete_Final varchar(255) NULL,
+    Usuario_Id int NULL,
+    Cierre_Tiquete_Inicial int NULL,
+    Cierre_Tiquete_Final int NULL,
     Cierre_Articulos float NULL,
     Cierre_Exento float NULL,
     Cierre_Gravado float NULL,
@@ -572,22 +573,23 @@ CREATE TABLE Caja_Cierre_Z (
     Cierre_No_Notas_Credito_ND int NULL,
     Cierre_Monto_Retencion_ND float NULL,
     Cierre_Monto_Percepcion_ND float NULL,
-    Cierre_Z_Mensual_id int NULL
+    Cierre_Z_Mensual_id int NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Caja_id, Cierre_id)
 )
 GO
 
 -- TOperacionCaja.7.vb:241
 CREATE TABLE Caja_Cierre_Z_Mensual (
-    Caja_id smallint NULL,
-    Usuario_id varchar(255) NULL,
-    Cierre_id int NULL,
+    Caja_id smallint NOT NULL,
+    Usuario_id int NULL,
+    Cierre_id int NOT NULL,
     Cierre_Fecha datetime NULL,
-    Emp_id smallint NULL,
-    Suc_id smallint NULL,
+    Emp_id smallint NOT NULL,
+    Suc_id smallint NOT NULL,
     Cierre_Anio int NULL,
     Cierre_Mes int NULL,
-    Cierre_Tiquete_Inicial varchar(255) NULL,
-    Cierre_Tiquete_Final varchar(255) NULL,
+    Cierre_Tiquete_Inicial int NULL,
+    Cierre_Tiquete_Final int NULL,
     Cierre_Articulos float NULL,
     Cierre_Exento float NULL,
     Cierre_Gravado float NULL,
@@ -662,7 +664,8 @@ CREATE TABLE Caja_Cierre_Z_Mensual (
     Cierre_No_Devoluciones_ND int NULL,
     Cierre_No_Notas_Credito_ND int NULL,
     Cierre_Monto_Retencion_ND float NULL,
-    Cierre_Monto_Percepcion_ND float NULL
+    Cierre_Monto_Percepcion_ND float NULL,
+    PRIMARY KEY (Emp_id, Suc_id, Caja_id, Cierre_id)
 )
 GO
 
@@ -817,7 +820,7 @@ GO
 
 -- TFacturaLinea.12.vb:114 (first seen in 013)
 CREATE TABLE Descuento_Venta_Cliente (
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL
 )
@@ -902,7 +905,7 @@ CREATE TABLE Exp_Cola_Respaldo_Orden (
     Emp_Id smallint NULL,
     CC_Id int NULL,
     Orden_Id int NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     Cola_Fec_Inclusion datetime NULL
 )
 GO
@@ -1076,7 +1079,7 @@ CREATE TABLE Exp_Orden_Detalle_Laboratorio_Descuento (
     Orden_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1281,11 +1284,11 @@ GO
 
 -- TFactura.31.vb:285 (first seen in 029)
 CREATE TABLE Factura_Detalle_Cupon (
-    Emp_Id smallint NULL,
+    Emp_Id int NULL,
     TipoDoc_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Caja_Id smallint NULL,
-    Factura_Id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
     Detalle_Id int NULL,
     Articulo_Id varchar(255) NULL,
     Promocion_Cupon_Id int NULL,
@@ -1343,12 +1346,16 @@ CREATE TABLE Factura_Detalle_Laboratorio_Descuento (
     Factura_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
 -- TFactura.27.vb:131
 CREATE TABLE Factura_Detalle_Observacion (
+    GrupoObs_Id int NULL,
+    Observ_Custom_Id int NULL,
+    FacObs_Nombre varchar(255) NULL,
+    GrupoObs_Tipo varchar(255) NULL,
     Emp_Id smallint NULL,
     TipoDoc_Id smallint NULL,
     Suc_Id smallint NULL,
@@ -1409,7 +1416,7 @@ CREATE TABLE Factura_Detalle_Serie (
     Detalle_Id int NULL,
     Detalle_Serie varchar(255) NULL,
     Detalle_Fecha datetime NULL,
-    Detalle_Devuelto float NULL,
+    Detalle_Devuelto bit NULL,
     Detalle_Fecha_Dev datetime NULL,
     Detalle_DiasGarantia int NULL
 )
@@ -1417,6 +1424,13 @@ GO
 
 -- TFactura.39.vb:157
 CREATE TABLE Factura_Detalle_ServExterno (
+    Articulo_id varchar(255) NULL,
+    Articulo_Nombre varchar(255) NULL,
+    pApMaterno varchar(255) NULL,
+    pSKU varchar(255) NULL,
+    pTipoMensaje int NULL,
+    pTipoServicio varchar(255) NULL,
+    Proveedor int NULL,
     rCodigoRespuesta varchar(255) NULL,
     Emp_Id smallint NULL,
     TipoDoc_Id smallint NULL,
@@ -1441,7 +1455,7 @@ CREATE TABLE Factura_Detalle_ServExterno (
     Servicio_Recibo_Moneda varchar(255) NULL,
     Factura_Moneda_Tipo_Cambio float NULL,
     Servicio_Llave_Consulta varchar(255) NULL,
-    Factura_Servicio_Externo varchar(255) NULL,
+    Factura_Servicio_Externo int NULL,
     Comision float NULL,
     Servicio_Empresa varchar(255) NULL,
     Servicio_Recibo_Consecutivo int NULL,
@@ -1472,7 +1486,7 @@ CREATE TABLE Factura_Documento_Entregado (
     Caja_Id smallint NULL,
     Factura_Id int NULL,
     Articulo_Id varchar(255) NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     Fecha_Entrega datetime NULL
 )
 GO
@@ -1541,7 +1555,7 @@ GO
 CREATE TABLE Impuesto_Exento_Cliente (
     Emp_id smallint NULL,
     Impuesto_id int NULL,
-    Cliente_id varchar(255) NULL
+    Cliente_id int NULL
 )
 GO
 
@@ -1638,7 +1652,7 @@ GO
 -- TFacturaLinea.12.vb:33
 CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
     Laboratorio_Descuento_Venta_Id int NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1741,7 +1755,7 @@ GO
 
 -- TFacturaLinea.12.vb:215
 CREATE TABLE Promocion_Cupon_Cliente (
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL
 )
@@ -1863,7 +1877,7 @@ GO
 CREATE TABLE Promocion_Volumen_Cliente (
     Emp_id smallint NULL,
     Promocion_Id int NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1911,7 +1925,7 @@ GO
 CREATE TABLE PV_Analiza_AcumuladoVsDeposito_Sucursal_Caja (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Usuario_id varchar(255) NULL,
+    Usuario_id int NULL,
     Deposito_Efectivo float NULL,
     Deposito_Cheque float NULL,
     Deposito_MonedaExt float NULL,
@@ -1949,7 +1963,7 @@ GO
 CREATE TABLE PV_Lista_Precios_Clientes (
     Emp_Id smallint NULL,
     ListaP_Id int NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -1957,8 +1971,8 @@ GO
 CREATE TABLE Pv_Prefactura_Web (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Usuario_Id varchar(255) NULL,
-    Cliente_Id varchar(255) NULL,
+    Usuario_Id int NULL,
+    Cliente_Id int NULL,
     Fecha_Actualizacion datetime NULL,
     Articulo_Id varchar(255) NULL
 )
@@ -2087,18 +2101,18 @@ GO
 
 -- TPreventa.10.vb:144
 CREATE TABLE PV_Preventa_Detalle_Impuestos (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
+    Emp_Id int NULL,
+    Suc_Id int NULL,
     Preventa_Id bigint NULL,
     Detalle_Id int NULL,
-    Articulo_Id varchar(255) NULL,
+    Articulo_Id varchar(50) NULL,
     Impuesto_Id int NULL,
     Impuesto_Porc float NULL,
     Impuesto_Cant float NULL,
     Impuesto_Precio float NULL,
     Impuesto_Porc_Original float NULL,
     Impuesto_Porc_Exoneracion float NULL,
-    TipoDoc_id smallint NULL
+    TipoDoc_id int NULL
 )
 GO
 
@@ -2110,7 +2124,7 @@ CREATE TABLE PV_Preventa_Detalle_Laboratorio_Descuento (
     Preventa_Id bigint NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -2170,16 +2184,16 @@ CREATE TABLE PV_Preventa_Detalle_Serie (
     Detalle_Serie varchar(255) NULL,
     Detalle_Fecha datetime NULL,
     Detalle_DiasGarantia int NULL,
-    Detalle_Devuelto float NULL,
+    Detalle_Devuelto bit NULL,
     Detalle_Fecha_Dev datetime NULL
 )
 GO
 
 -- TPreventa.10.vb:273
 CREATE TABLE PV_Preventa_Detalle_Servicio (
-    Emp_Id smallint NULL,
-    TipoDoc_id smallint NULL,
-    Suc_Id smallint NULL,
+    Emp_Id int NULL,
+    TipoDoc_id int NULL,
+    Suc_Id int NULL,
     Preventa_Id bigint NULL,
     Servicio_id int NULL,
     Detalle_Monto float NULL,
@@ -2304,10 +2318,10 @@ CREATE TABLE Regalia_Encabezado (
     Regalia_Id int NULL,
     Preventa_Id bigint NULL,
     Bodega_Id int NULL,
-    Cliente_Id varchar(255) NULL,
+    Cliente_Id int NULL,
     Operacion_id int NULL,
     Cierre_id int NULL,
-    Usuario_Id varchar(255) NULL,
+    Usuario_Id int NULL,
     Vendedor_Id int NULL,
     Regalia_Fecha datetime NULL,
     Regalia_Articulos float NULL,
@@ -2363,7 +2377,7 @@ CREATE TABLE Servicio_Externo_Conciliacion_Local (
     Conciliacion_Total float NULL,
     Conciliacion_Comision float NULL,
     Conciliacion_Mensaje varchar(255) NULL,
-    Factura_Servicio_Externo varchar(255) NULL
+    Factura_Servicio_Externo int NULL
 )
 GO
 
@@ -2628,7 +2642,7 @@ CREATE TABLE Ticket_Detalle_Laboratorio_Descuento (
     Factura_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Laboratorio_Monto float NULL,
-    Cliente_Id varchar(255) NULL
+    Cliente_Id int NULL
 )
 GO
 
@@ -2709,7 +2723,7 @@ CREATE TABLE Ticket_Detalle_ServExterno (
     Servicio_Recibo_Moneda varchar(255) NULL,
     Factura_Moneda_Tipo_Cambio float NULL,
     Servicio_Llave_Consulta varchar(255) NULL,
-    Factura_Servicio_Externo varchar(255) NULL,
+    Factura_Servicio_Externo int NULL,
     Comision float NULL,
     Servicio_Empresa varchar(255) NULL,
     Servicio_Recibo_Consecutivo int NULL,
@@ -2797,4 +2811,289 @@ CREATE TABLE Video_Programa_x_Sucursal (
     Programa_Id int NULL,
     Suc_Id smallint NULL
 )
+GO
+
+-- Till closing (TOperacionCaja.CerrarCaja): totals the till's documents and withdrawals of the closing into its
+-- Caja_Cierre row (the X report, TOperacionCaja.ListKey) and marks it closed; Cierre_Z_id 0 = not yet in a Z closing.
+-- Sales are the cash and credit invoices (TipoDoc 1 and 4) of Ticket_Encabezado, returns its TipoDoc 3 documents.
+CREATE PROCEDURE dbo.PV_Cerrar_Caja @Emp_id int, @Suc_id int, @Caja_id int, @Operacion_id int, @Cierre_id int,
+    @Deposito varchar(50), @Fecha_Cierre datetime
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Articulos float, @Exento float, @Gravado float, @Descuento float, @Impuesto float, @Redondeo float
+    DECLARE @Subtotal float, @Total float, @Efectivo float, @Tarjeta float, @Cheque float, @Cupon float
+    DECLARE @Monedero float, @NotaCredito float, @Puntos float, @CoPago float, @Creditos float
+    DECLARE @Inicial int, @Final int, @No_Contados int, @No_Creditos int, @Devoluciones float, @No_Devoluciones int
+    SELECT @Articulos = ISNULL(SUM(Factura_Articulos), 0), @Exento = ISNULL(SUM(Factura_Exento), 0),
+           @Gravado = ISNULL(SUM(Factura_Gravado), 0), @Descuento = ISNULL(SUM(Factura_Descuento), 0),
+           @Impuesto = ISNULL(SUM(Factura_Impuesto), 0), @Redondeo = ISNULL(SUM(Factura_Redondeo), 0),
+           @Subtotal = ISNULL(SUM(Factura_Subtotal), 0), @Total = ISNULL(SUM(Factura_Total), 0),
+           @Efectivo = ISNULL(SUM(Factura_FP_Efectivo), 0), @Tarjeta = ISNULL(SUM(Factura_FP_Tarjeta), 0),
+           @Cheque = ISNULL(SUM(Factura_FP_Cheque), 0), @Cupon = ISNULL(SUM(Factura_FP_Cupon), 0),
+           @Monedero = ISNULL(SUM(Factura_FP_Monedero), 0), @NotaCredito = ISNULL(SUM(Factura_FP_NotaCredito), 0),
+           @Puntos = ISNULL(SUM(Factura_FP_Puntos), 0), @CoPago = ISNULL(SUM(Factura_FP_CoPago), 0),
+           @Creditos = ISNULL(SUM(CASE WHEN TipoDoc_id = 4 THEN Factura_Total ELSE 0 END), 0),
+           @No_Creditos = ISNULL(SUM(CASE WHEN TipoDoc_id = 4 THEN 1 ELSE 0 END), 0),
+           @No_Contados = ISNULL(SUM(CASE WHEN TipoDoc_id = 1 THEN 1 ELSE 0 END), 0),
+           @Inicial = ISNULL(MIN(Factura_Id), 0), @Final = ISNULL(MAX(Factura_Id), 0)
+      FROM Ticket_Encabezado
+     WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id AND Cierre_id = @Cierre_id
+       AND TipoDoc_id IN (1, 4) AND ISNULL(Factura_Estado, '') <> 'AN'
+    SELECT @Devoluciones = ISNULL(SUM(Factura_Total), 0), @No_Devoluciones = COUNT(*)
+      FROM Ticket_Encabezado
+     WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id AND Cierre_id = @Cierre_id AND TipoDoc_id = 3
+    UPDATE Caja_Cierre
+       SET Cierre_Estado = 'CLOSE', Cierre_Fecha_Cierre = @Fecha_Cierre, Cierre_Deposito = @Deposito,
+           Operacion_id = @Operacion_id, Cierre_Z_id = 0,
+           Cierre_Articulos = @Articulos, Cierre_Exento = @Exento, Cierre_Gravado = @Gravado, Cierre_Subtotal = @Subtotal,
+           Cierre_Descuento = @Descuento, Cierre_Impuesto = @Impuesto, Cierre_Redondeo = @Redondeo,
+           Cierre_Total_Sin_Redondeo = @Total - @Redondeo, Cierre_Total = @Total,
+           Cierre_FP_Efectivo = @Efectivo, Cierre_FP_Tarjeta = @Tarjeta, Cierre_FP_Cheque = @Cheque,
+           Cierre_FP_Cupon = @Cupon, Cierre_FP_Monedero = @Monedero, Cierre_FP_NotaCredito = @NotaCredito,
+           Cierre_FP_Puntos = @Puntos, Cierre_FP_CoPago = @CoPago,
+           Cierre_Devoluciones = @Devoluciones, Cierre_Devoluciones_Efectivo = @Devoluciones, Cierre_Devoluciones_Credito = 0,
+           Cierre_Inicial_TC = @Inicial, Cierre_Final_TC = @Final, Cierre_Articulos_TC = @Articulos,
+           Cierre_Exento_TC = @Exento, Cierre_Gravado_TC = @Gravado, Cierre_Descuento_TC = @Descuento,
+           Cierre_Impuesto_TC = @Impuesto, Cierre_Redondeo_TC = @Redondeo, Cierre_Creditos_TC = @Creditos,
+           Cierre_Devoluciones_TC = @Devoluciones, Cierre_Notas_Credito_TC = 0, Cierre_No_Creditos_TC = @No_Creditos,
+           Cierre_No_Devoluciones_TC = @No_Devoluciones, Cierre_No_Notas_Credito_TC = 0, Cierre_No_Contados_TC = @No_Contados,
+           Cierre_Ret_Efectivo = (SELECT ISNULL(SUM(Retiro_Efectivo), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id),
+           Cierre_Ret_Tarjeta = (SELECT ISNULL(SUM(Retiro_Tarjeta), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id),
+           Cierre_Ret_Cheque = (SELECT ISNULL(SUM(Retiro_Cheque), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id),
+           Cierre_Ret_Cupon = (SELECT ISNULL(SUM(Retiro_Cupon), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id),
+           Cierre_Ret_Monedero = (SELECT ISNULL(SUM(Retiro_Monedero), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id),
+           Cierre_Ret_NotaCredito = (SELECT ISNULL(SUM(Retiro_NotaCredito), 0) FROM Caja_Cierre_Retiro R WHERE R.Emp_id = @Emp_id AND R.Suc_id = @Suc_id AND R.Caja_id = @Caja_id AND R.Cierre_id = @Cierre_id)
+     WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id AND Cierre_id = @Cierre_id
+END
+GO
+-- Daily Z closing (TOperacionCaja.CerrarCaja_CierreZ): the till's closed closings not yet in a Z (Cierre_Z_id 0) are
+-- summed into the next Caja_Cierre_Z row (ListKey_CierreZ reads it) and take its number.
+CREATE PROCEDURE dbo.PV_Cerrar_Caja_Cierre_Z @Emp_id int, @Suc_id int, @Caja_id int, @Fecha_Cierre datetime, @Usuario_id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Z int
+    IF NOT EXISTS (SELECT 1 FROM Caja_Cierre WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
+                      AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0)
+        RAISERROR('No hay cierres de caja pendientes de cierre Z', 16, 1)
+    ELSE
+    BEGIN
+        SELECT @Z = ISNULL(MAX(Cierre_id), 0) + 1 FROM Caja_Cierre_Z WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id
+        INSERT INTO Caja_Cierre_Z (Emp_Id, Suc_Id, Caja_Id, Cierre_id, Cierre_Anio, Cierre_Mes, Cierre_Dia, Cierre_Fecha, Usuario_Id,
+               Cierre_Tiquete_Inicial, Cierre_Tiquete_Final, Cierre_Articulos, Cierre_Exento, Cierre_Gravado, Cierre_Descuento,
+               Cierre_Impuesto, Cierre_Redondeo, Cierre_Creditos, Cierre_Devoluciones, Cierre_Notas_Credito, Cierre_No_Creditos,
+               Cierre_No_Devoluciones, Cierre_No_Notas_Credito, Cierre_Retencion, Cierre_Retencion_Contado, Cierre_Retencion_Credito,
+               Cierre_Percepcion, Cierre_Percepcion_Contado, Cierre_Percepcion_Credito, Cierre_No_Contados_TC, Cierre_Z_Mensual_id)
+        SELECT @Emp_id, @Suc_id, @Caja_id, @Z, YEAR(@Fecha_Cierre), MONTH(@Fecha_Cierre), DAY(@Fecha_Cierre), @Fecha_Cierre, @Usuario_id,
+               MIN(Cierre_Inicial_TC), MAX(Cierre_Final_TC), SUM(ISNULL(Cierre_Articulos, 0)), SUM(ISNULL(Cierre_Exento, 0)),
+               SUM(ISNULL(Cierre_Gravado, 0)), SUM(ISNULL(Cierre_Descuento, 0)), SUM(ISNULL(Cierre_Impuesto, 0)),
+               SUM(ISNULL(Cierre_Redondeo, 0)), SUM(ISNULL(Cierre_Creditos_TC, 0)), SUM(ISNULL(Cierre_Devoluciones, 0)),
+               SUM(ISNULL(Cierre_Notas_Credito_TC, 0)), SUM(ISNULL(Cierre_No_Creditos_TC, 0)), SUM(ISNULL(Cierre_No_Devoluciones_TC, 0)),
+               SUM(ISNULL(Cierre_No_Notas_Credito_TC, 0)), 0, 0, 0, 0, 0, 0, SUM(ISNULL(Cierre_No_Contados_TC, 0)), 0
+          FROM Caja_Cierre
+         WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0
+        UPDATE Caja_Cierre SET Cierre_Z_id = @Z
+         WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0
+        UPDATE Caja SET Caja_Fec_Ult_Cierre_Z = @Fecha_Cierre WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id
+    END
+END
+GO
+-- Monthly Z closing (TOperacionCaja.CerrarCaja_CierreZMensual): the till's Z closings of the year and month not yet in a
+-- monthly one are summed into the next Caja_Cierre_Z_Mensual row, with the month's card and bank payments beside it.
+CREATE PROCEDURE dbo.PV_Cerrar_Caja_Cierre_Z_Mensual @Emp_id int, @Suc_id int, @Caja_id int, @Anio int, @Mes int, @Usuario_id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @M int
+    SELECT @M = ISNULL(MAX(Cierre_id), 0) + 1 FROM Caja_Cierre_Z_Mensual WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
+    INSERT INTO Caja_Cierre_Z_Mensual (Emp_id, Suc_id, Caja_id, Cierre_id, Cierre_Anio, Cierre_Mes, Cierre_Fecha, Usuario_id,
+           Cierre_Tiquete_Inicial, Cierre_Tiquete_Final, Cierre_Articulos, Cierre_Exento, Cierre_Gravado, Cierre_Descuento,
+           Cierre_Impuesto, Cierre_Redondeo, Cierre_Creditos, Cierre_Devoluciones, Cierre_Notas_Credito, Cierre_No_Creditos,
+           Cierre_No_Devoluciones, Cierre_No_Notas_Credito, Cierre_No_Contados_TC)
+    SELECT @Emp_id, @Suc_id, @Caja_id, @M, @Anio, @Mes, GETDATE(), @Usuario_id,
+           MIN(Cierre_Tiquete_Inicial), MAX(Cierre_Tiquete_Final), SUM(ISNULL(Cierre_Articulos, 0)), SUM(ISNULL(Cierre_Exento, 0)),
+           SUM(ISNULL(Cierre_Gravado, 0)), SUM(ISNULL(Cierre_Descuento, 0)), SUM(ISNULL(Cierre_Impuesto, 0)),
+           SUM(ISNULL(Cierre_Redondeo, 0)), SUM(ISNULL(Cierre_Creditos, 0)), SUM(ISNULL(Cierre_Devoluciones, 0)),
+           SUM(ISNULL(Cierre_Notas_Credito, 0)), SUM(ISNULL(Cierre_No_Creditos, 0)), SUM(ISNULL(Cierre_No_Devoluciones, 0)),
+           SUM(ISNULL(Cierre_No_Notas_Credito, 0)), SUM(ISNULL(Cierre_No_Contados_TC, 0))
+      FROM Caja_Cierre_Z
+     WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id AND Cierre_Anio = @Anio AND Cierre_Mes = @Mes
+       AND ISNULL(Cierre_Z_Mensual_id, 0) = 0
+    INSERT INTO Caja_Cierre_Z_Mensual_Tarjeta (Emp_id, Suc_id, Caja_id, Cierre_id, Tarjeta_id, Cierre_Monto, Cierre_No_Documentos)
+    SELECT @Emp_id, @Suc_id, @Caja_id, @M, P.Tarjeta_id, SUM(P.Pago_Total), COUNT(*)
+      FROM Ticket_Forma_Pago P INNER JOIN Ticket_Encabezado T ON T.Emp_Id = P.Emp_Id AND T.TipoDoc_id = P.TipoDoc_id
+           AND T.Suc_Id = P.Suc_Id AND T.Caja_Id = P.Caja_Id AND T.Factura_Id = P.Ticket_Id
+     WHERE P.Emp_Id = @Emp_id AND P.Suc_Id = @Suc_id AND P.Caja_Id = @Caja_id AND P.Tipo_Id = 2
+       AND YEAR(T.Factura_Fecha) = @Anio AND MONTH(T.Factura_Fecha) = @Mes
+     GROUP BY P.Tarjeta_id
+    INSERT INTO Caja_Cierre_Z_Mensual_Banco (Emp_id, Suc_id, Caja_id, Cierre_id, Banco_id, Cierre_Monto, Cierre_No_Documentos)
+    SELECT @Emp_id, @Suc_id, @Caja_id, @M, P.Banco_Id, SUM(P.Pago_Total), COUNT(*)
+      FROM Ticket_Forma_Pago P INNER JOIN Ticket_Encabezado T ON T.Emp_Id = P.Emp_Id AND T.TipoDoc_id = P.TipoDoc_id
+           AND T.Suc_Id = P.Suc_Id AND T.Caja_Id = P.Caja_Id AND T.Factura_Id = P.Ticket_Id
+     WHERE P.Emp_Id = @Emp_id AND P.Suc_Id = @Suc_id AND P.Caja_Id = @Caja_id AND P.Tipo_Id = 4
+       AND YEAR(T.Factura_Fecha) = @Anio AND MONTH(T.Factura_Fecha) = @Mes
+     GROUP BY P.Banco_Id
+    UPDATE Caja_Cierre_Z SET Cierre_Z_Mensual_id = @M
+     WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id AND Cierre_Anio = @Anio AND Cierre_Mes = @Mes
+       AND ISNULL(Cierre_Z_Mensual_id, 0) = 0
+    UPDATE Caja SET Caja_Fec_Ult_Cierre_Z_Mensual = GETDATE() WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id
+END
+GO
+-- Receivables interface (TInterface_CXC.Insertar_Factura_CXC): the credit invoice becomes an open document of the
+-- customer in CxC_Facturas, numbered "Suc-Caja-Factura" as the interface's entry lines are.
+CREATE PROCEDURE dbo.PV_Interface_Facturas_CxC @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint
+AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO CxC_Facturas (Empresa, Cliente, Numero, Estado, Tipo, id_tipodoc, Fecha, Vencimiento, Moneda, Contado, Monto, Saldo,
+           subtotal, SubExento, descuento, ImpVentas, Concepto, Vendedor, Sucursal, CreacionLocal, Pendiente, FechaTransaccion, Fecha_Actualizacion)
+    SELECT T.Emp_Id, T.Cliente_Id, CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
+           1, T.TipoDoc_id, T.TipoDoc_id, T.Factura_Fecha, DATEADD(day, ISNULL(T.Factura_Cliente_Plazo, 0), T.Factura_Fecha), 1,
+           CASE WHEN T.TipoDoc_id = 4 THEN 0 ELSE 1 END, T.Factura_Total, T.Factura_Total, T.Factura_Subtotal, T.Factura_Exento,
+           T.Factura_Descuento, T.Factura_Impuesto, 'Factura ' + CAST(T.Factura_Id AS varchar(20)), T.Vendedor_Id, T.Suc_Id, 1, 0, GETDATE(), GETDATE()
+      FROM Ticket_Encabezado T
+     WHERE T.Emp_Id = @Emp_Id AND T.TipoDoc_id = @TipoDoc_Id AND T.Suc_Id = @Suc_Id AND T.Caja_Id = @Caja_Id AND T.Factura_Id = @Factura_Id
+END
+GO
+-- Receivables interface of a return (TInterface_CXC.Insertar_Devolucion_CXC): the return becomes a credit note of the
+-- customer in cxc_Notas and lowers the balance of the invoice it returns.
+CREATE PROCEDURE dbo.PV_Interface_Notas_CxC @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Devolucion_Id bigint, @Usuario_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO cxc_Notas (Empresa, Cliente, Numero, Estado, Tipo, id_tipodoc, Fecha, Vencimiento, Usuario, Monto, Saldo, Subtotal,
+           Descuento, ImpVentas, Concepto, Moneda, Sucursal, CreacionLocal, pendiente, FechaTransaccion, Fecha_Actualizacion)
+    SELECT T.Emp_Id, T.Cliente_Id, CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
+           1, T.TipoDoc_id, T.TipoDoc_id, T.Factura_Fecha, T.Factura_Fecha, CAST(@Usuario_Id AS varchar(20)), T.Factura_Total, T.Factura_Total,
+           T.Factura_Subtotal, T.Factura_Descuento, T.Factura_Impuesto, 'Devolucion ' + CAST(T.Factura_Id AS varchar(20)), 1, T.Suc_Id, 1, 0,
+           GETDATE(), GETDATE()
+      FROM Ticket_Encabezado T
+     WHERE T.Emp_Id = @Emp_Id AND T.TipoDoc_id = @TipoDoc_Id AND T.Suc_Id = @Suc_Id AND T.Caja_Id = @Caja_Id AND T.Factura_Id = @Devolucion_Id
+    UPDATE CxC_Facturas
+       SET Saldo = Saldo - ISNULL((SELECT SUM(T.Factura_Total) FROM Ticket_Encabezado T WHERE T.Emp_Id = @Emp_Id AND T.TipoDoc_id = @TipoDoc_Id
+                                    AND T.Suc_Id = @Suc_Id AND T.Caja_Id = @Caja_Id AND T.Factura_Id = @Devolucion_Id), 0),
+           Fecha_Actualizacion = GETDATE()
+     WHERE Empresa = @Emp_Id
+       AND Numero IN (SELECT CAST(D.Suc_Factura AS varchar(10)) + '-' + CAST(D.Caja_Factura AS varchar(10)) + '-' + CAST(D.Factura_Id AS varchar(20))
+                        FROM Factura_Devolucion D
+                       WHERE D.Emp_Id = @Emp_Id AND D.TipoDoc_Id = @TipoDoc_Id AND D.Suc_Id = @Suc_Id AND D.Caja_Id = @Caja_Id
+                         AND D.Devolucion_Id = @Devolucion_Id)
+END
+GO
+-- SAP interface (TFactura.Insertar_Factura_CXC_SAP): the invoice is staged in SAP_Factura_Encabezado, not yet posted
+-- (Numero_Factura_SAP 0), for the SAP-side agent WCFSAP serves.
+CREATE PROCEDURE dbo.PV_Interface_Facturas_SAP @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint
+AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO SAP_Factura_Encabezado (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id, Documento, Cliente_id, Factura_Fecha,
+           Factura_Vencimiento, Moneda_id, Vendedor_Id, Numero_Factura_SAP)
+    SELECT T.Emp_Id, T.TipoDoc_id, T.Suc_Id, T.Caja_Id, T.Factura_Id,
+           CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
+           T.Cliente_Id, T.Factura_Fecha, DATEADD(day, ISNULL(T.Factura_Cliente_Plazo, 0), T.Factura_Fecha), 1, T.Vendedor_Id, 0
+      FROM Ticket_Encabezado T
+     WHERE T.Emp_Id = @Emp_Id AND T.TipoDoc_id = @TipoDoc_Id AND T.Suc_Id = @Suc_Id AND T.Caja_Id = @Caja_Id AND T.Factura_Id = @Factura_Id
+END
+GO
+-- SAP interface of a return (TDevolucion.Insertar_Devolucion_CXC_SAP, given the returned invoice): each return of the
+-- invoice is staged as a credit note in SAP_NotasCxC_Encabezado, with the invoice it returns in SAP_NotasCxC_Devolucion.
+CREATE PROCEDURE dbo.PV_Interface_Notas_SAP @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint, @Usuario_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    INSERT INTO SAP_NotasCxC_Encabezado (Emp_Id, TipoDoc_id, Suc_Id, Caja_id, Factura_id, Documento, Cliente_id, Factura_Fecha,
+           Factura_Vencimiento, Moneda_id, Vendedor_Id, Numero_Factura_SAP, Comentario)
+    SELECT T.Emp_Id, T.TipoDoc_id, T.Suc_Id, T.Caja_Id, T.Factura_Id,
+           CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
+           T.Cliente_Id, T.Factura_Fecha, T.Factura_Fecha, 1, T.Vendedor_Id, 0, 'Devolucion de la factura ' + CAST(@Factura_Id AS varchar(20))
+      FROM Ticket_Encabezado T INNER JOIN Factura_Devolucion D ON D.Emp_Id = T.Emp_Id AND D.TipoDoc_Id = T.TipoDoc_id
+           AND D.Suc_Id = T.Suc_Id AND D.Caja_Id = T.Caja_Id AND D.Devolucion_Id = T.Factura_Id
+     WHERE D.Emp_Id = @Emp_Id AND D.Suc_Factura = @Suc_Id AND D.Caja_Factura = @Caja_Id AND D.Factura_Id = @Factura_Id
+    INSERT INTO SAP_NotasCxC_Devolucion (Emp_Id, TipoDoc_id, Suc_id, FactTipoDoc_id, FactSuc_id, FactCaja_id, FactFactura_id, FactDocumento)
+    SELECT D.Emp_Id, D.TipoDoc_Id, D.Suc_Id, D.TipoDoc_Factura, D.Suc_Factura, D.Caja_Factura, D.Factura_Id,
+           CAST(D.Suc_Factura AS varchar(10)) + '-' + CAST(D.Caja_Factura AS varchar(10)) + '-' + CAST(D.Factura_Id AS varchar(20))
+      FROM Factura_Devolucion D
+     WHERE D.Emp_Id = @Emp_Id AND D.Suc_Factura = @Suc_Id AND D.Caja_Factura = @Caja_Id AND D.Factura_Id = @Factura_Id
+END
+GO
+-- Redo an invoice (TFactura.ReHacer): the ticket, its lines, taxes and payments take the new number, under the current
+-- operation, till closing and user.
+CREATE PROCEDURE dbo.Pv_Factura_Rehacer @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint,
+    @Factura_Id_Nueva bigint, @Operacion_Id int, @Cierre_Id int, @Usuario_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    UPDATE Ticket_Encabezado SET Factura_Id = @Factura_Id_Nueva, Operacion_id = @Operacion_Id, Cierre_id = @Cierre_Id, Usuario_Id = @Usuario_Id
+     WHERE Emp_Id = @Emp_Id AND TipoDoc_id = @TipoDoc_Id AND Suc_Id = @Suc_Id AND Caja_Id = @Caja_Id AND Factura_Id = @Factura_Id
+    UPDATE Ticket_Detalle SET Factura_Id = @Factura_Id_Nueva
+     WHERE Emp_Id = @Emp_Id AND TipoDoc_id = @TipoDoc_Id AND Suc_Id = @Suc_Id AND Caja_Id = @Caja_Id AND Factura_Id = @Factura_Id
+    UPDATE Ticket_Detalle_Impuestos SET Factura_Id = @Factura_Id_Nueva
+     WHERE Emp_Id = @Emp_Id AND TipoDoc_id = @TipoDoc_Id AND Suc_Id = @Suc_Id AND Caja_Id = @Caja_Id AND Factura_Id = @Factura_Id
+    UPDATE Ticket_Forma_Pago SET Ticket_Id = @Factura_Id_Nueva
+     WHERE Emp_Id = @Emp_Id AND TipoDoc_id = @TipoDoc_Id AND Suc_Id = @Suc_Id AND Caja_Id = @Caja_Id AND Ticket_Id = @Factura_Id
+END
+GO
+-- Pre-invoice article searches of the web/mobile sales agent (TFacturaLinea): the branch's articles for sale with the
+-- price of the customer's price level (Cliente_Precio 1-6 picks AxS_Precio1-6).
+CREATE PROCEDURE dbo.INV_Prefactura_BuscarArticulos @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cliente_Id int, @Articulo varchar(100),
+    @Categoria_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
+           CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
+                WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
+      FROM Articulo_Info A INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Articulo_Id = A.Articulo_Id AND S.Suc_Id = @Suc_Id
+           LEFT JOIN Cliente C ON C.Emp_Id = A.Emp_Id AND C.Cliente_Id = @Cliente_Id
+     WHERE A.Emp_Id = @Emp_Id AND ISNULL(S.AxS_Activo_Venta, 1) = 1
+       AND (@Categoria_Id = 0 OR A.Categoria_Id = @Categoria_Id)
+       AND (A.Articulo_Id = @Articulo OR A.Articulo_Codigo_Principal = @Articulo OR A.Articulo_Nombre LIKE '%' + @Articulo + '%')
+     ORDER BY A.Articulo_Nombre
+END
+GO
+-- The articles suggested with an article (Articulo_Sugerido), priced as above.
+CREATE PROCEDURE dbo.INV_Prefactura_BuscarArticulos_Sugeridos @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cliente_Id int, @Articulo varchar(100)
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
+           CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
+                WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
+      FROM Articulo_Sugerido G INNER JOIN Articulo_Info A ON A.Emp_Id = G.Emp_Id AND A.Articulo_Id = G.Sustituto_Id
+           INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Articulo_Id = A.Articulo_Id AND S.Suc_Id = @Suc_Id
+           LEFT JOIN Cliente C ON C.Emp_Id = A.Emp_Id AND C.Cliente_Id = @Cliente_Id
+     WHERE G.Emp_Id = @Emp_Id AND G.Articulo_Id = @Articulo AND ISNULL(S.AxS_Activo_Venta, 1) = 1
+     ORDER BY A.Articulo_Nombre
+END
+GO
+-- The one article (by id or main code) the mobile pre-sale loads, priced as above.
+CREATE PROCEDURE dbo.INV_Prefactura_CargarArticulo @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cliente_Id int, @Articulo varchar(100),
+    @Categoria_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
+           CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
+                WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
+      FROM Articulo_Info A INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Articulo_Id = A.Articulo_Id AND S.Suc_Id = @Suc_Id
+           LEFT JOIN Cliente C ON C.Emp_Id = A.Emp_Id AND C.Cliente_Id = @Cliente_Id
+     WHERE A.Emp_Id = @Emp_Id AND (A.Articulo_Id = @Articulo OR A.Articulo_Codigo_Principal = @Articulo)
+       AND (@Categoria_Id = 0 OR A.Categoria_Id = @Categoria_Id)
+END
+GO
+-- The articles the user keeps for the customer's web pre-invoice (Pv_Prefactura_Web), priced as above.
+CREATE PROCEDURE dbo.INV_Prefactura_web_articulos_temporales @Emp_Id int, @Suc_Id int, @Cliente_Id int, @Usuario_Id int, @Bodega_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
+           CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
+                WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio, W.Fecha_Actualizacion
+      FROM Pv_Prefactura_Web W INNER JOIN Articulo_Info A ON A.Emp_Id = W.Emp_Id AND A.Articulo_Id = W.Articulo_Id
+           LEFT JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Articulo_Id = A.Articulo_Id AND S.Suc_Id = W.Suc_Id
+           LEFT JOIN Cliente C ON C.Emp_Id = W.Emp_Id AND C.Cliente_Id = W.Cliente_Id
+     WHERE W.Emp_Id = @Emp_Id AND W.Suc_Id = @Suc_Id AND W.Cliente_Id = @Cliente_Id AND W.Usuario_Id = @Usuario_Id
+     ORDER BY W.Fecha_Actualizacion
+END
 GO

@@ -222,3 +222,108 @@ CREATE TABLE Tipo_Redondeo (
     Tipo_Redondeo_Fec_Actualizacion datetime NULL
 )
 GO
+
+-- Price-policy order (TPrecioPolitica): Listar lists the company's policies in their order (Politica_Orden), those of
+-- the zone and branch given (0 = any); Anterior/Siguiente swap a policy with the one before/after it in that list;
+-- Primero/Ultimo/Posicion move it to the first, last or given place of the company's order; Reordena numbers the order
+-- again from 1 without gaps.
+CREATE PROCEDURE dbo.Precio_Politica_Listar @Emp_Id int, @Zona_Id int, @Suc_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT P.Emp_Id, P.Politica_Id, P.Politica_Nombre, P.Politica_Orden, P.Categoria_Id, P.SubCategoria_Id,
+           P.Politica_Fecha_Inicio, P.Politica_Fecha_Final, P.Precio_Tipo_Formula_Id, P.Politica_Porcentaje_Monto_Aplicar,
+           P.Tipo_Redondeo_Id, P.Politica_Precio_Origen, P.Politica_Precio_Destino, P.Politica_sucursales, P.Politica_Ult_Calculo
+      FROM Precio_Politica P
+     WHERE P.Emp_Id = @Emp_Id
+       AND (@Zona_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Zona Z WHERE Z.Emp_Id = P.Emp_Id AND Z.Politica_Id = P.Politica_Id AND Z.Zona_Id = @Zona_Id))
+       AND (@Suc_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Sucursal S WHERE S.Emp_Id = P.Emp_Id AND S.Politica_Id = P.Politica_Id AND S.Suc_Id = @Suc_Id))
+     ORDER BY P.Politica_Orden
+END
+GO
+CREATE PROCEDURE dbo.Precio_Politica_Anterior @Emp_Id int, @Zona_Id int, @Suc_Id int, @Politica_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Orden int, @Otra int, @Otra_Orden int
+    SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    SELECT @Otra_Orden = MAX(P.Politica_Orden) FROM Precio_Politica P
+     WHERE P.Emp_Id = @Emp_Id AND P.Politica_Orden < @Orden
+       AND (@Zona_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Zona Z WHERE Z.Emp_Id = P.Emp_Id AND Z.Politica_Id = P.Politica_Id AND Z.Zona_Id = @Zona_Id))
+       AND (@Suc_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Sucursal S WHERE S.Emp_Id = P.Emp_Id AND S.Politica_Id = P.Politica_Id AND S.Suc_Id = @Suc_Id))
+    IF @Otra_Orden IS NOT NULL
+    BEGIN
+        SELECT @Otra = Politica_Id FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Orden = @Otra_Orden
+        UPDATE Precio_Politica SET Politica_Orden = @Orden WHERE Emp_Id = @Emp_Id AND Politica_Id = @Otra
+        UPDATE Precio_Politica SET Politica_Orden = @Otra_Orden WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    END
+END
+GO
+CREATE PROCEDURE dbo.Precio_Politica_Siguiente @Emp_Id int, @Zona_Id int, @Suc_Id int, @Politica_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Orden int, @Otra int, @Otra_Orden int
+    SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    SELECT @Otra_Orden = MIN(P.Politica_Orden) FROM Precio_Politica P
+     WHERE P.Emp_Id = @Emp_Id AND P.Politica_Orden > @Orden
+       AND (@Zona_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Zona Z WHERE Z.Emp_Id = P.Emp_Id AND Z.Politica_Id = P.Politica_Id AND Z.Zona_Id = @Zona_Id))
+       AND (@Suc_Id = 0 OR EXISTS (SELECT 1 FROM Precio_Politica_X_Sucursal S WHERE S.Emp_Id = P.Emp_Id AND S.Politica_Id = P.Politica_Id AND S.Suc_Id = @Suc_Id))
+    IF @Otra_Orden IS NOT NULL
+    BEGIN
+        SELECT @Otra = Politica_Id FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Orden = @Otra_Orden
+        UPDATE Precio_Politica SET Politica_Orden = @Orden WHERE Emp_Id = @Emp_Id AND Politica_Id = @Otra
+        UPDATE Precio_Politica SET Politica_Orden = @Otra_Orden WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    END
+END
+GO
+CREATE PROCEDURE dbo.Precio_Politica_Posicion @Emp_Id int, @Politica_Id int, @Posicion int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Orden int
+    SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    IF @Posicion < @Orden
+        UPDATE Precio_Politica SET Politica_Orden = Politica_Orden + 1
+         WHERE Emp_Id = @Emp_Id AND Politica_Orden >= @Posicion AND Politica_Orden < @Orden
+    IF @Posicion > @Orden
+        UPDATE Precio_Politica SET Politica_Orden = Politica_Orden - 1
+         WHERE Emp_Id = @Emp_Id AND Politica_Orden > @Orden AND Politica_Orden <= @Posicion
+    UPDATE Precio_Politica SET Politica_Orden = @Posicion WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+END
+GO
+CREATE PROCEDURE dbo.Precio_Politica_Primero @Emp_Id int, @Politica_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Primera int
+    SELECT @Primera = MIN(Politica_Orden) FROM Precio_Politica WHERE Emp_Id = @Emp_Id
+    EXEC dbo.Precio_Politica_Posicion @Emp_Id, @Politica_Id, @Primera
+END
+GO
+CREATE PROCEDURE dbo.Precio_Politica_Ultimo @Emp_Id int, @Politica_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Ultima int
+    SELECT @Ultima = MAX(Politica_Orden) FROM Precio_Politica WHERE Emp_Id = @Emp_Id
+    EXEC dbo.Precio_Politica_Posicion @Emp_Id, @Politica_Id, @Ultima
+END
+GO
+CREATE PROCEDURE dbo.Precio_Reordena_Politica @Emp_Id int
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Numero int, @Orden int, @Politica int
+    SET @Numero = 0
+    -- Every order is first made negative (unnumbered, keeping its rank), then numbered 1, 2, ... lowest first.
+    UPDATE Precio_Politica SET Politica_Orden = -1 - ISNULL(Politica_Orden, 0) WHERE Emp_Id = @Emp_Id
+    WHILE EXISTS (SELECT 1 FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Orden < 0)
+    BEGIN
+        SELECT @Orden = MAX(Politica_Orden) FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Orden < 0
+        SELECT @Politica = MIN(Politica_Id) FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Orden = @Orden
+        SET @Numero = @Numero + 1
+        UPDATE Precio_Politica SET Politica_Orden = @Numero WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica
+    END
+END
+GO

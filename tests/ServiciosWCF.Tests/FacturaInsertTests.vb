@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports Xunit
 Imports ServiciosWCF
+Imports WELVAVEX.AccesoTablas
 
 ''' <summary>
 ''' Create invoice (WCFFacturacion.Factura_Insert → 020 TFactura.Insert) through the service as the
@@ -42,14 +43,10 @@ Public Class FacturaInsertTests
         Return vTabla
     End Function
 
-    ' Create invoice: a cash sale of one line is saved with its header, line and payment, and the
-    ' line's quantity leaves stock through the inventory queue.
-    <Fact>
-    Public Sub FacturaInsert_GuardaEncabezadoLineaPagoYSalidaDeInventario()
-        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
-            Escalar("Delete From " & vTabla & " Where Emp_Id = 23500")
-        Next
-        Dim vLlave As Object() = {"Emp_Id", 23500, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", 77L}
+    ' A cash sale of one line (2 x 50 + 13 tax = 113, paid in cash) as the point of sale sends it,
+    ' for company pEmp, invoice pFactura and till closing pCierre.
+    Private Shared Function Venta(pEmp As Integer, pFactura As Long, pCierre As Integer) As DataSet
+        Dim vLlave As Object() = {"Emp_Id", pEmp, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", pFactura}
         Dim vFecha As New Date(2031, 7, 1)
         Dim vDatos As New DataSet()
         vDatos.Tables.Add(Tabla("Encabezado", "SubDoc_id Cliente_Plazo Cliente_Precio Afiliado_Id Operacion_id Vendedor_Id Puntos Costo Costo_Dolar " &
@@ -59,22 +56,33 @@ Public Class FacturaInsertTests
             "Factura_Cliente_Telefono Cliente_Direccion Cliente_Cedula Cliente_DUI Afiliado Afiliado_CodigoInterno Afiliado_Parentesco Usuario Vendedor " &
             "Nota_Pie Nota_Encabezado Cliente_Telefono Cliente_Registro CF_Tarjeta_Id Unidad_Simbolo Serie_id Resolucion_id Resolucion_Tipo_Comprobante_FE " &
             "Identificacion_Id Identificacion_Nombre Identificacion_Direccion Identificacion_Correo Factura_Numero_CAI MonederoTarj_id",
-            vLlave.Concat({"Tipo_Id", 1, "Bodega_Id", 3, "Cliente_Id", 9L, "Cliente", "Cliente 23500", "Cierre_id", 4, "Usuario_Id", 1, "Fecha", vFecha,
+            vLlave.Concat({"Tipo_Id", 1, "Bodega_Id", 3, "Cliente_Id", 9L, "Cliente", "Cliente " & pEmp, "Cierre_id", pCierre, "Usuario_Id", 1, "Fecha", vFecha,
             "Resolucion_Fecha", vFecha, "Resolucion_Fec_Vencimiento", vFecha, "Articulos", 2.0, "Gravado", 100.0,
             "Subtotal", 100.0, "Impuesto", 13.0, "Total", 113.0, "FP_Efectivo", 113.0, "Factura_Origen", "PV", "Estado", "A"}).ToArray()))
         vDatos.Tables.Add(Tabla("Detalle", "Saldo Costo_Unitario Descuento_Monto Descuento_Porc Gasto_Monto Puntaje Regalo Costo_Unitario_Dolar Tipo_Cambio " &
             "Tiene_Serie Peso_Total Costo_Fact Precio_Original Desc_Financiero_Porc Desc_Financiero_Monto PV_Alerta_Id", "Articulo_Nombre Unidad_Simbolo",
-            vLlave.Concat({"Articulo_Id", "A-23500", "Bodega_Id", 3, "Cantidad", 2.0, "Precio_Unitario", 50.0, "Impuesto_Monto", 13.0, "Impuesto_Porc", 13.0,
+            vLlave.Concat({"Articulo_Id", "A-" & pEmp, "Bodega_Id", 3, "Cantidad", 2.0, "Precio_Unitario", 50.0, "Impuesto_Monto", 13.0, "Impuesto_Porc", 13.0,
             "Total", 113.0}).ToArray()))
         vDatos.Tables.Add(Tabla("FormaPago", "Moneda_Id Banco_Id Tarjeta_id Total_Moneda Total_Tipo_Cambio Suc_Ref Caj_Ref Fac_Ref Pago_Cupon_Automatico " &
             "Cierre_Id Autorizador_Id Tarjeta_Impuesto", "Numero Descripcion Aprovacion MonederoTarj_Id Pago_Fecha_Vencimiento",
-            "Emp_Id", 23500, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Ticket_Id", 77L, "Tipo_Id", 1, "Total", 113.0))
+            "Emp_Id", pEmp, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Ticket_Id", pFactura, "Tipo_Id", 1, "Total", 113.0))
 
         ' A sale without tax exemption: its exemption fields come empty.
         For Each vColumna In {"Factura_Exonera_Tipo", "Factura_Exonera_NumDoc", "Factura_Exonera_Nombre", "Factura_Exonera_Fecha", "Factura_Exonera_Porcentaje", "Factura_Exonera_Registro_Doc"}
             vDatos.Tables("Encabezado").Columns.Add(vColumna)
         Next
 
+        Return vDatos
+    End Function
+
+    ' Create invoice: a cash sale of one line is saved with its header, line and payment, and the
+    ' line's quantity leaves stock through the inventory queue.
+    <Fact>
+    Public Sub FacturaInsert_GuardaEncabezadoLineaPagoYSalidaDeInventario()
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = 23500")
+        Next
+        Dim vDatos = Venta(23500, 77L, 4)
         Dim vRespuesta = New WCFFacturacion().Factura_Insert(Token(), vDatos)
         Assert.True(vRespuesta = "", vRespuesta)
 
@@ -82,5 +90,45 @@ Public Class FacturaInsertTests
         Assert.Equal(50.0, CDbl(Escalar("Select Detalle_Precio_Unitario From Ticket_Detalle Where Emp_Id = 23500 And Factura_Id = 77 And Detalle_Id = 1")))
         Assert.Equal(113.0, CDbl(Escalar("Select Pago_Total From Ticket_Forma_Pago Where Emp_Id = 23500 And Ticket_Id = 77")))
         Assert.Equal(-2.0, CDbl(Escalar("Select Cola_Cantidad From INV_Cola_Existencias Where Emp_Id = 23500 And Articulo_Id = 'A-23500'")))
+    End Sub
+
+    ' Close the till: the till is opened, a sale is made under its closing, the closing (X) totals the
+    ' sale and its cash payment, and the daily Z closing sums the closed till.
+    <Fact>
+    Public Sub CierreCaja_XyZ_TotalizanLaVentaDelTurno()
+        For Each vTabla In {"Caja", "Caja_Cierre", "Caja_Cierre_Articulos", "Caja_Cierre_Bitacora", "Caja_Cierre_Z", "Ticket_Encabezado",
+                            "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = 23501")
+        Next
+        Escalar("Insert Into Caja (Emp_Id, Suc_Id, Caja_Id, Caja_Nombre, Caja_Operacion) Values (23501, 1, 2, 'Caja 2', 6)")
+        Dim vServicio As New WCFFacturacion()
+        Dim vArticulos As New DataSet()
+        vArticulos.Tables.Add(Tabla("Articulos", "", "").Clone())
+        Dim vApertura As New TRegCajaCierre With {.Emp_id = 23501, .Suc_id = 1, .Caja_id = 2, .Cierre_id = 7, .Usuario_id = 1, .Operacion_id = 3,
+            .Fecha_Apertura = New Date(2031, 7, 1, 8, 0, 0), .Fecha_Cierre = New Date(2031, 7, 1, 8, 0, 0), .Estado = "OPEN", .Monto_Apertura_Efect = 20, .Articulos = vArticulos}
+        Dim vRespuesta = vServicio.OperacionCaja_Insertar(Token(), vApertura)
+        Assert.True(vRespuesta = "", vRespuesta)
+        Assert.Equal(7L, CLng(Escalar("Select Caja_Operacion From Caja Where Emp_Id = 23501")))
+
+        vRespuesta = vServicio.Factura_Insert(Token(), Venta(23501, 5L, 7))
+        Assert.True(vRespuesta = "", vRespuesta)
+
+        Dim vCierre = vServicio.OperacionCaja_ListKey(Token(), 23501, 1, 2, 7)
+        vCierre.Deposito = "D-1"
+        Assert.True(vServicio.OperacionCaja_Cerrar(Token(), vCierre))
+        Dim vX = vServicio.OperacionCaja_ListKey(Token(), 23501, 1, 2, 7)
+        Assert.Equal("CLOSE", vX.Estado)
+        Assert.Equal(113.0, vX.FP_Efectivo)
+        Assert.Equal(100.0, vX.Gravado_TC)
+        Assert.Equal(13.0, vX.Impuesto_TC)
+        Assert.Equal(1, vX.No_Contados_TC)
+
+        vRespuesta = vServicio.OperacionCaja_Cerrar_CierreZ(Token(), 23501, 1, 2, 1, New Date(2031, 7, 1, 22, 0, 0))
+        Assert.True(vRespuesta = "", vRespuesta)
+        Dim vZ = vServicio.OperacionCajaCierreZ_ListKey(Token(), 23501, 1, 2, 1).Tables(0).Rows(0)
+        Assert.Equal(100.0, CDbl(vZ("Cierre_Gravado")))
+        Assert.Equal(13.0, CDbl(vZ("Cierre_Impuesto")))
+        Assert.Equal(5, CInt(vZ("Cierre_Tiquete_Inicial")))
+        Assert.Equal(1, CInt(Escalar("Select Cierre_Z_id From Caja_Cierre Where Emp_id = 23501 And Cierre_id = 7")))
     End Sub
 End Class

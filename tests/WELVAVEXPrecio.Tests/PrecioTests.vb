@@ -130,4 +130,42 @@ Public Class PrecioTests
         Assert.Equal(0, CInt(Escalar("Select Count(*) From Precio_Politica Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vPrimera.Col.Politica_Id)))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From Precio_Politica_X_Sucursal Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vSegunda.Col.Politica_Id)))
     End Sub
+
+    ' The names of the company's policies as Listar gives them, in their order.
+    Private Shared Function Nombres(pPolitica As TPrecioPolitica, pEmpresa As Integer, pSucursal As Integer) As String
+        Dim vLista = pPolitica.Listar(pEmpresa, 0, pSucursal)
+        Assert.True(vLista IsNot Nothing, pPolitica.MSG_Error)
+        Return String.Join(",", vLista.Tables("Tabla").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Politica_Nombre"))))
+    End Function
+
+    <Fact>
+    Public Sub Politica_SeListaYSeRecorreEnSuOrden()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vIds As New List(Of Integer)
+        For Each vNombre In {"A", "B", "C"}
+            Dim vNueva = Politica(vEmpresa, vNombre)
+            Assert.True(vNueva.Insert(), vNueva.MSG_Error)
+            vIds.Add(vNueva.Col.Politica_Id)
+            Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, @p2)", vEmpresa, vNueva.Col.Politica_Id, If(vNombre = "B", 2, 1))
+        Next
+        Dim vPolitica As New TPrecioPolitica(Conexion())
+        Assert.Equal("A,B,C", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("A,C", Nombres(vPolitica, vEmpresa, 1))
+
+        Assert.Equal("", vPolitica.Siguiente(vEmpresa, 0, 0, vIds(0)))
+        Assert.Equal("B,A,C", Nombres(vPolitica, vEmpresa, 0))
+        ' Within branch 1, C's previous policy is A.
+        Assert.Equal("", vPolitica.Anterior(vEmpresa, 0, 1, vIds(2)))
+        Assert.Equal("B,C,A", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Ultimo(vEmpresa, vIds(1)))
+        Assert.Equal("C,A,B", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Primero(vEmpresa, vIds(1)))
+        Assert.Equal("B,C,A", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Posicion(vEmpresa, vIds(0), 2))
+        Assert.Equal("B,A,C", Nombres(vPolitica, vEmpresa, 0))
+
+        Escalar("Update Precio_Politica Set Politica_Orden = Politica_Orden * 10 Where Emp_Id = @p0", vEmpresa)
+        Assert.Equal("", vPolitica.Reordena_Politica(vEmpresa))
+        Assert.Equal("1,2,3", String.Join(",", vPolitica.Listar(vEmpresa, 0, 0).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Politica_Orden")))))
+    End Sub
 End Class
