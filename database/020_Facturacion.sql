@@ -2820,7 +2820,7 @@ CREATE PROCEDURE dbo.PV_Cerrar_Caja @Emp_id int, @Suc_id int, @Caja_id int, @Ope
     @Deposito varchar(50), @Fecha_Cierre datetime
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Articulos float, @Exento float, @Gravado float, @Descuento float, @Impuesto float, @Redondeo float
     DECLARE @Subtotal float, @Total float, @Efectivo float, @Tarjeta float, @Cheque float, @Cupon float
     DECLARE @Monedero float, @NotaCredito float, @Puntos float, @CoPago float, @Creditos float
@@ -2872,7 +2872,7 @@ GO
 CREATE PROCEDURE dbo.PV_Cerrar_Caja_Cierre_Z @Emp_id int, @Suc_id int, @Caja_id int, @Fecha_Cierre datetime, @Usuario_id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Z int
     IF NOT EXISTS (SELECT 1 FROM Caja_Cierre WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
                       AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0)
@@ -2904,7 +2904,7 @@ GO
 CREATE PROCEDURE dbo.PV_Cerrar_Caja_Cierre_Z_Mensual @Emp_id int, @Suc_id int, @Caja_id int, @Anio int, @Mes int, @Usuario_id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @M int
     SELECT @M = ISNULL(MAX(Cierre_id), 0) + 1 FROM Caja_Cierre_Z_Mensual WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
     INSERT INTO Caja_Cierre_Z_Mensual (Emp_id, Suc_id, Caja_id, Cierre_id, Cierre_Anio, Cierre_Mes, Cierre_Fecha, Usuario_id,
@@ -2945,7 +2945,7 @@ GO
 CREATE PROCEDURE dbo.PV_Interface_Facturas_CxC @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     INSERT INTO CxC_Facturas (Empresa, Cliente, Numero, Estado, Tipo, id_tipodoc, Fecha, Vencimiento, Moneda, Contado, Monto, Saldo,
            subtotal, SubExento, descuento, ImpVentas, Concepto, Vendedor, Sucursal, CreacionLocal, Pendiente, FechaTransaccion, Fecha_Actualizacion)
     SELECT T.Emp_Id, T.Cliente_Id, CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
@@ -2961,7 +2961,7 @@ GO
 CREATE PROCEDURE dbo.PV_Interface_Notas_CxC @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Devolucion_Id bigint, @Usuario_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     INSERT INTO cxc_Notas (Empresa, Cliente, Numero, Estado, Tipo, id_tipodoc, Fecha, Vencimiento, Usuario, Monto, Saldo, Subtotal,
            Descuento, ImpVentas, Concepto, Moneda, Sucursal, CreacionLocal, pendiente, FechaTransaccion, Fecha_Actualizacion)
     SELECT T.Emp_Id, T.Cliente_Id, CAST(T.Suc_Id AS varchar(10)) + '-' + CAST(T.Caja_Id AS varchar(10)) + '-' + CAST(T.Factura_Id AS varchar(20)),
@@ -2986,7 +2986,7 @@ GO
 CREATE PROCEDURE dbo.PV_Interface_Facturas_SAP @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     INSERT INTO SAP_Factura_Encabezado (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id, Documento, Cliente_id, Factura_Fecha,
            Factura_Vencimiento, Moneda_id, Vendedor_Id, Numero_Factura_SAP)
     SELECT T.Emp_Id, T.TipoDoc_id, T.Suc_Id, T.Caja_Id, T.Factura_Id,
@@ -3001,7 +3001,7 @@ GO
 CREATE PROCEDURE dbo.PV_Interface_Notas_SAP @Emp_Id int, @TipoDoc_Id int, @Suc_Id int, @Caja_Id int, @Factura_Id bigint, @Usuario_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     INSERT INTO SAP_NotasCxC_Encabezado (Emp_Id, TipoDoc_id, Suc_Id, Caja_id, Factura_id, Documento, Cliente_id, Factura_Fecha,
            Factura_Vencimiento, Moneda_id, Vendedor_Id, Numero_Factura_SAP, Comentario)
     SELECT T.Emp_Id, T.TipoDoc_id, T.Suc_Id, T.Caja_Id, T.Factura_Id,
@@ -3023,7 +3023,7 @@ CREATE PROCEDURE dbo.Pv_Factura_Rehacer @Emp_Id int, @TipoDoc_Id int, @Suc_Id in
     @Factura_Id_Nueva bigint, @Operacion_Id int, @Cierre_Id int, @Usuario_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Ticket_Encabezado SET Factura_Id = @Factura_Id_Nueva, Operacion_id = @Operacion_Id, Cierre_id = @Cierre_Id, Usuario_Id = @Usuario_Id
      WHERE Emp_Id = @Emp_Id AND TipoDoc_id = @TipoDoc_Id AND Suc_Id = @Suc_Id AND Caja_Id = @Caja_Id AND Factura_Id = @Factura_Id
     UPDATE Ticket_Detalle SET Factura_Id = @Factura_Id_Nueva
@@ -3040,7 +3040,7 @@ CREATE PROCEDURE dbo.INV_Prefactura_BuscarArticulos @Emp_Id int, @Suc_Id int, @B
     @Categoria_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
            CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
                 WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
@@ -3056,7 +3056,7 @@ GO
 CREATE PROCEDURE dbo.INV_Prefactura_BuscarArticulos_Sugeridos @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cliente_Id int, @Articulo varchar(100)
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
            CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
                 WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
@@ -3072,7 +3072,7 @@ CREATE PROCEDURE dbo.INV_Prefactura_CargarArticulo @Emp_Id int, @Suc_Id int, @Bo
     @Categoria_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
            CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
                 WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio
@@ -3086,7 +3086,7 @@ GO
 CREATE PROCEDURE dbo.INV_Prefactura_web_articulos_temporales @Emp_Id int, @Suc_Id int, @Cliente_Id int, @Usuario_Id int, @Bodega_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Categoria_Id, S.AxS_Porc_Impuesto Impuesto_Porc,
            CASE ISNULL(C.Cliente_Precio, 1) WHEN 2 THEN S.AxS_Precio2 WHEN 3 THEN S.AxS_Precio3 WHEN 4 THEN S.AxS_Precio4
                 WHEN 5 THEN S.AxS_Precio5 WHEN 6 THEN S.AxS_Precio6 ELSE S.AxS_Precio1 END Precio, W.Fecha_Actualizacion

@@ -230,7 +230,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Listar @Emp_Id int, @Zona_Id int, @Suc_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT P.Emp_Id, P.Politica_Id, P.Politica_Nombre, P.Politica_Orden, P.Categoria_Id, P.SubCategoria_Id,
            P.Politica_Fecha_Inicio, P.Politica_Fecha_Final, P.Precio_Tipo_Formula_Id, P.Politica_Porcentaje_Monto_Aplicar,
            P.Tipo_Redondeo_Id, P.Politica_Precio_Origen, P.Politica_Precio_Destino, P.Politica_sucursales, P.Politica_Ult_Calculo
@@ -244,7 +244,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Anterior @Emp_Id int, @Zona_Id int, @Suc_Id int, @Politica_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Orden int, @Otra int, @Otra_Orden int
     SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
     SELECT @Otra_Orden = MAX(P.Politica_Orden) FROM Precio_Politica P
@@ -262,7 +262,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Siguiente @Emp_Id int, @Zona_Id int, @Suc_Id int, @Politica_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Orden int, @Otra int, @Otra_Orden int
     SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
     SELECT @Otra_Orden = MIN(P.Politica_Orden) FROM Precio_Politica P
@@ -280,7 +280,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Posicion @Emp_Id int, @Politica_Id int, @Posicion int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Orden int
     SELECT @Orden = Politica_Orden FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
     IF @Posicion < @Orden
@@ -295,7 +295,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Primero @Emp_Id int, @Politica_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Primera int
     SELECT @Primera = MIN(Politica_Orden) FROM Precio_Politica WHERE Emp_Id = @Emp_Id
     EXEC dbo.Precio_Politica_Posicion @Emp_Id, @Politica_Id, @Primera
@@ -304,7 +304,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Politica_Ultimo @Emp_Id int, @Politica_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Ultima int
     SELECT @Ultima = MAX(Politica_Orden) FROM Precio_Politica WHERE Emp_Id = @Emp_Id
     EXEC dbo.Precio_Politica_Posicion @Emp_Id, @Politica_Id, @Ultima
@@ -313,7 +313,7 @@ GO
 CREATE PROCEDURE dbo.Precio_Reordena_Politica @Emp_Id int
 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Numero int, @Orden int, @Politica int
     SET @Numero = 0
     -- Every order is first made negative (unnumbered, keeping its rank), then numbered 1, 2, ... lowest first.
@@ -325,5 +325,91 @@ BEGIN
         SET @Numero = @Numero + 1
         UPDATE Precio_Politica SET Politica_Orden = @Numero WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica
     END
+END
+GO
+-- Calculated prices per branch (TPrecioArticuloXSucursal): PAxS_PrecioN is the price a policy calculated,
+-- PAxS_PrecioN_Actual the price in force, PAxS_PrecioN_Estado its review state and PAxS_Estado the article's.
+CREATE PROCEDURE dbo.Precio_Articulo_X_Sucursal_Consultar @Emp_Id int, @Suc_Id int, @Tipo_Articulo_Id int, @Articulo_Id varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT P.*, A.Articulo_Nombre, A.Articulo_Codigo_Principal, A.Tipo_Articulo_id
+      FROM Precio_Articulo_x_Sucursal P INNER JOIN Articulo_Info A ON A.Emp_Id = P.Emp_Id AND A.Articulo_Id = P.Articulo_Id
+     WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id
+       AND (@Tipo_Articulo_Id = 0 OR A.Tipo_Articulo_id = @Tipo_Articulo_Id)
+       AND (@Articulo_Id IS NULL OR @Articulo_Id = '' OR P.Articulo_Id = @Articulo_Id)
+     ORDER BY A.Articulo_Nombre
+END
+GO
+-- The branch's calculated prices of one price level (@Precio 1-6) from a policy (0 = any) in a state ('' = any).
+CREATE PROCEDURE dbo.Precio_Articulo_X_Sucursal_Listar @Emp_Id int, @Suc_Id int, @Politica_Id int, @Tipo_Articulo_Id int,
+    @Precio int, @Estado varchar(10)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT P.Emp_Id, P.Suc_Id, P.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, @Precio Precio,
+           CASE @Precio WHEN 2 THEN P.PAxS_Precio2 WHEN 3 THEN P.PAxS_Precio3 WHEN 4 THEN P.PAxS_Precio4
+                WHEN 5 THEN P.PAxS_Precio5 WHEN 6 THEN P.PAxS_Precio6 ELSE P.PAxS_Precio1 END Precio_Calculado,
+           CASE @Precio WHEN 2 THEN P.PAxS_Precio2_Actual WHEN 3 THEN P.PAxS_Precio3_Actual WHEN 4 THEN P.PAxS_Precio4_Actual
+                WHEN 5 THEN P.PAxS_Precio5_Actual WHEN 6 THEN P.PAxS_Precio6_Actual ELSE P.PAxS_Precio1_Actual END Precio_Actual,
+           CASE @Precio WHEN 2 THEN P.PAxS_Politica_Precio2 WHEN 3 THEN P.PAxS_Politica_Precio3 WHEN 4 THEN P.PAxS_Politica_Precio4
+                WHEN 5 THEN P.PAxS_Politica_Precio5 WHEN 6 THEN P.PAxS_Politica_Precio6 ELSE P.PAxS_Politica_Precio1 END Politica_Id,
+           CASE @Precio WHEN 2 THEN P.PAxS_Precio2_Estado WHEN 3 THEN P.PAxS_Precio3_Estado WHEN 4 THEN P.PAxS_Precio4_Estado
+                WHEN 5 THEN P.PAxS_Precio5_Estado WHEN 6 THEN P.PAxS_Precio6_Estado ELSE P.PAxS_Precio1_Estado END Precio_Estado,
+           P.PAxS_Estado, P.PAxS_CostoNeto, P.PAxS_CostoNeto_Actual, P.PAxS_Fecha_Calculo, P.PAxS_MensajeError
+      FROM Precio_Articulo_x_Sucursal P INNER JOIN Articulo_Info A ON A.Emp_Id = P.Emp_Id AND A.Articulo_Id = P.Articulo_Id
+     WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id
+       AND (@Tipo_Articulo_Id = 0 OR A.Tipo_Articulo_id = @Tipo_Articulo_Id)
+       AND (@Politica_Id = 0 OR @Politica_Id = CASE @Precio WHEN 2 THEN P.PAxS_Politica_Precio2 WHEN 3 THEN P.PAxS_Politica_Precio3
+                WHEN 4 THEN P.PAxS_Politica_Precio4 WHEN 5 THEN P.PAxS_Politica_Precio5 WHEN 6 THEN P.PAxS_Politica_Precio6
+                ELSE P.PAxS_Politica_Precio1 END)
+       AND (@Estado IS NULL OR @Estado = '' OR P.PAxS_Estado = @Estado)
+     ORDER BY A.Articulo_Nombre
+END
+GO
+-- Sets the review state of one calculated price (@Precio 1-6) of an article in a branch.
+CREATE PROCEDURE dbo.Precio_Articulo_X_Sucursal_Estado @Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50), @Precio int, @Estado varchar(10)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Precio1_Estado = CASE WHEN @Precio = 1 THEN @Estado ELSE PAxS_Precio1_Estado END,
+           PAxS_Precio2_Estado = CASE WHEN @Precio = 2 THEN @Estado ELSE PAxS_Precio2_Estado END,
+           PAxS_Precio3_Estado = CASE WHEN @Precio = 3 THEN @Estado ELSE PAxS_Precio3_Estado END,
+           PAxS_Precio4_Estado = CASE WHEN @Precio = 4 THEN @Estado ELSE PAxS_Precio4_Estado END,
+           PAxS_Precio5_Estado = CASE WHEN @Precio = 5 THEN @Estado ELSE PAxS_Precio5_Estado END,
+           PAxS_Precio6_Estado = CASE WHEN @Precio = 6 THEN @Estado ELSE PAxS_Precio6_Estado END
+     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Articulo_Id = @Articulo_Id
+END
+GO
+-- Authorizing puts the calculated prices and costs in force (the prices in force before are kept as _Anterior) and
+-- marks the article 'A'; rejecting keeps the prices in force, sets the calculated ones back to them and marks it 'R'.
+CREATE PROCEDURE dbo.Precio_Calculo_Autorizar @Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Precio1_Anterior = ISNULL(PAxS_Precio1_Actual, 0), PAxS_Precio2_Anterior = ISNULL(PAxS_Precio2_Actual, 0),
+           PAxS_Precio3_Anterior = ISNULL(PAxS_Precio3_Actual, 0), PAxS_Precio4_Anterior = ISNULL(PAxS_Precio4_Actual, 0),
+           PAxS_Precio5_Anterior = ISNULL(PAxS_Precio5_Actual, 0), PAxS_Precio6_Anterior = ISNULL(PAxS_Precio6_Actual, 0),
+           PAxS_Precio1_Actual = PAxS_Precio1, PAxS_Precio2_Actual = PAxS_Precio2, PAxS_Precio3_Actual = PAxS_Precio3,
+           PAxS_Precio4_Actual = PAxS_Precio4, PAxS_Precio5_Actual = PAxS_Precio5, PAxS_Precio6_Actual = PAxS_Precio6,
+           PAxS_CostoNeto_Actual = PAxS_CostoNeto, PAxS_CostoBruto_Actual = PAxS_CostoBruto, PAxS_PrecioMaximo_Actual = PAxS_PrecioMaximo,
+           PAxS_Politica_Precio1_Actual = PAxS_Politica_Precio1, PAxS_Politica_Precio2_Actual = PAxS_Politica_Precio2,
+           PAxS_Politica_Precio3_Actual = PAxS_Politica_Precio3, PAxS_Politica_Precio4_Actual = PAxS_Politica_Precio4,
+           PAxS_Politica_Precio5_Actual = PAxS_Politica_Precio5, PAxS_Politica_Precio6_Actual = PAxS_Politica_Precio6,
+           PAxS_Estado = 'A'
+     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Articulo_Id = @Articulo_Id
+END
+GO
+CREATE PROCEDURE dbo.Precio_Calculo_Rechazar @Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Precio1 = PAxS_Precio1_Actual, PAxS_Precio2 = PAxS_Precio2_Actual, PAxS_Precio3 = PAxS_Precio3_Actual,
+           PAxS_Precio4 = PAxS_Precio4_Actual, PAxS_Precio5 = PAxS_Precio5_Actual, PAxS_Precio6 = PAxS_Precio6_Actual,
+           PAxS_Estado = 'R'
+     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Articulo_Id = @Articulo_Id
 END
 GO

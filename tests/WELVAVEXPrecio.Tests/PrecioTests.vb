@@ -168,4 +168,26 @@ Public Class PrecioTests
         Assert.Equal("", vPolitica.Reordena_Politica(vEmpresa))
         Assert.Equal("1,2,3", String.Join(",", vPolitica.Listar(vEmpresa, 0, 0).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Politica_Orden")))))
     End Sub
+
+    <Fact>
+    Public Sub PrecioCalculado_SeListaYAlAutorizarseQuedaVigente()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "C" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Cafe 1kg')", vEmpresa, vArticulo)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 1000).Insert())
+
+        Dim vPrecio As New TPrecioArticuloXSucursal(Conexion())
+        Dim vFila = vPrecio.Listar(vEmpresa, 1, 0, 0, "P", 1).Tables("Tabla").Rows.Cast(Of DataRow)().Single()
+        Assert.Equal(1000D, CDec(vFila("Precio_Calculado")))
+        Assert.Equal(900D, CDec(vFila("Precio_Actual")))
+        Assert.Equal("", New TPrecioArticuloXSucursal(Conexion()).Estado(vEmpresa, 1, vArticulo, 1, "V"))
+
+        Assert.True(New TPrecioArticuloXSucursal(Conexion()).Autorizar(vEmpresa, 1, vArticulo))
+        Dim vVigente = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vVigente.ListKey(), vVigente.MSG_Error)
+        Assert.Equal(1000D, vVigente.Col.PAxS_Precio1_Actual)
+        Assert.Equal("A", vVigente.Col.PAxS_Estado)
+        Assert.Equal(900D, CDec(Escalar("Select PAxS_Precio1_Anterior From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
+        Assert.Equal("V", CStr(Escalar("Select PAxS_Precio1_Estado From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
+    End Sub
 End Class
