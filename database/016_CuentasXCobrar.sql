@@ -263,6 +263,9 @@ CREATE TABLE cxc_Clientes (
 )
 GO
 CREATE TABLE CxC_Facturas (
+    -- Late fee calculated on the document and the part of it paid (TCXCRecibo.ListFacturas, CXC_Mora_Pago).
+    Mora_Calculada float NOT NULL DEFAULT 0,
+    Mora_Pagada float NOT NULL DEFAULT 0,
     Saldo float NULL,
     Empresa bigint NULL,
     Cliente bigint NULL,
@@ -547,4 +550,32 @@ CREATE TABLE tipo_cambios (
     Fecha datetime NULL,
     Moneda bigint NULL
 )
+GO
+
+-- After a receipt (TCXCRecibo.Cliente_FacturasVencidas): the customer is marked as having overdue documents
+-- (cxc_Clientes.Vencidas) while an invoice of theirs with a balance is past its due date.
+CREATE PROCEDURE dbo.CXC_CierreCtesVencidosXCliente @Empresa int, @Cliente bigint
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE cxc_Clientes
+       SET Vencidas = CASE WHEN EXISTS (SELECT 1 FROM CxC_Facturas F WHERE F.Empresa = @Empresa AND F.Cliente = @Cliente
+                                           AND ISNULL(F.Saldo, 0) > 0 AND F.Vencimiento < GETDATE()) THEN 1 ELSE 0 END,
+           Fecha_Actualizacion = GETDATE()
+     WHERE Empresa = @Empresa AND Numero = @Cliente
+END
+GO
+-- Late-fee payment of a receipt line (TCXCRecibo.Ejecutar_MoraPago): the document's paid late fee grows by the fee
+-- part of the payment, and the receipt (@TipoDocPadre, @NumDocPadre) is tied to the document by that amount.
+CREATE PROCEDURE dbo.CXC_Mora_Pago @Empresa int, @TipoDoc int, @Numero varchar(255), @TipoDocPadre int, @NumDocPadre varchar(255),
+    @Tipo varchar(10), @Mora float, @Abono_Capital float, @Abono_Mora float
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE CxC_Facturas SET Mora_Pagada = Mora_Pagada + @Abono_Mora, Fecha_Actualizacion = GETDATE()
+     WHERE Empresa = @Empresa AND Tipo = @TipoDoc AND Numero = @Numero
+    INSERT INTO cxc_DetalleDocumentos (TipoDocPadre, NumDocPadre, TipoDocDetalle, NumDocDetalle, Abono, Fecha, Saldo_DocDetalle, id_empresa,
+           Fecha_Actualizacion)
+    VALUES (@TipoDocPadre, @NumDocPadre, @TipoDoc, @Numero, @Abono_Mora, GETDATE(), 0, @Empresa, GETDATE())
+END
 GO
