@@ -157,6 +157,8 @@ GO
 
 -- TPrecioArticuloXProveedor.vb:19
 CREATE TABLE Precio_Articulo_X_Proveedor (
+    PAxP_Orden int NULL,
+    Articulo_Proveedor_Fecha_Modificacion datetime NULL,
     Emp_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
     Prov_Id bigint NULL
@@ -411,5 +413,109 @@ BEGIN
            PAxS_Precio4 = PAxS_Precio4_Actual, PAxS_Precio5 = PAxS_Precio5_Actual, PAxS_Precio6 = PAxS_Precio6_Actual,
            PAxS_Estado = 'R'
      WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Articulo_Id = @Articulo_Id
+END
+GO
+
+-- Tables the code of this part (and its 015 facade methods) reads or writes.
+-- Tablas_Precio.Designer.vb:101
+CREATE TABLE Precio_Articulo_Importacion_costo (
+    Emp_Id int NULL,
+    Articulo_Importacion_id bigint NULL,
+    Parametro_Fecha_Actualizacion datetime NULL,
+    Politica_Id bigint NULL
+)
+GO
+-- Rounding rule (TTipoRedondeo.Redondear): the value is taken to a multiple of the rule's Escala_Final, up ('A'), down ('B')
+-- or to the nearest; values below Escala_Inicial, or with no rule, stay as they are.
+CREATE PROCEDURE dbo.spPrecioRedondeoSelect @Emp_Id int, @Tipo_Redondeo_Id int, @Valor decimal(18,4)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Paso decimal(18,4), @Escala_Inicial decimal(18,4), @Tipo_Redondeo varchar(10)
+    SET @Paso = 0
+    SET @Escala_Inicial = 0
+    SELECT @Paso = ISNULL(Tipo_Redondeo_Escala_Final, 0), @Escala_Inicial = ISNULL(Tipo_Redondeo_Escala_Inicial, 0),
+           @Tipo_Redondeo = Tipo_Redondeo_Tipo
+      FROM Tipo_Redondeo WHERE Emp_Id = @Emp_Id AND Tipo_Redondeo_id = @Tipo_Redondeo_Id
+    SELECT CASE WHEN @Paso <= 0 OR @Valor < @Escala_Inicial THEN @Valor WHEN @Tipo_Redondeo = 'A' THEN CEILING(@Valor / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(@Valor / @Paso) * @Paso ELSE ROUND(@Valor / @Paso, 0) * @Paso END AS Resultado
+END
+GO
+-- Price calculation of a policy (TPrecioPolitica.Calculo): in the branch given (0 = the policy's branches), each article of
+-- the policy (all when it names none, less its exceptions) gets as calculated price of the destination level the price in
+-- force of the origin level plus the policy's percentage (the article's own, where it has one), rounded by the policy's
+-- rule; the price waits for review (PAxS_Estado 'P') under the policy's number.
+CREATE PROCEDURE dbo.Precio_Politica_Calculo_Job @Emp_Id int, @Suc_Id int, @Politica_Id int
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Origen int, @Destino int, @Porcentaje float, @Redondeo_Id int
+    DECLARE @Paso decimal(18,4), @Escala_Inicial decimal(18,4), @Tipo_Redondeo varchar(10)
+    SELECT @Origen = CAST(Politica_Precio_Origen AS int), @Destino = CAST(Politica_Precio_Destino AS int),
+           @Porcentaje = ISNULL(Politica_Porcentaje_Monto_Aplicar, 0), @Redondeo_Id = Tipo_Redondeo_Id
+      FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    SET @Paso = 0
+    SET @Escala_Inicial = 0
+    SELECT @Paso = ISNULL(Tipo_Redondeo_Escala_Final, 0), @Escala_Inicial = ISNULL(Tipo_Redondeo_Escala_Inicial, 0),
+           @Tipo_Redondeo = Tipo_Redondeo_Tipo
+      FROM Tipo_Redondeo WHERE Emp_Id = @Emp_Id AND Tipo_Redondeo_id = @Redondeo_Id
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Precio1 = CASE WHEN @Destino = 1 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio1 END,
+           PAxS_Politica_Precio1 = CASE WHEN @Destino = 1 THEN @Politica_Id ELSE PAxS_Politica_Precio1 END,
+           PAxS_Precio2 = CASE WHEN @Destino = 2 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio2 END,
+           PAxS_Politica_Precio2 = CASE WHEN @Destino = 2 THEN @Politica_Id ELSE PAxS_Politica_Precio2 END,
+           PAxS_Precio3 = CASE WHEN @Destino = 3 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio3 END,
+           PAxS_Politica_Precio3 = CASE WHEN @Destino = 3 THEN @Politica_Id ELSE PAxS_Politica_Precio3 END,
+           PAxS_Precio4 = CASE WHEN @Destino = 4 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio4 END,
+           PAxS_Politica_Precio4 = CASE WHEN @Destino = 4 THEN @Politica_Id ELSE PAxS_Politica_Precio4 END,
+           PAxS_Precio5 = CASE WHEN @Destino = 5 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio5 END,
+           PAxS_Politica_Precio5 = CASE WHEN @Destino = 5 THEN @Politica_Id ELSE PAxS_Politica_Precio5 END,
+           PAxS_Precio6 = CASE WHEN @Destino = 6 THEN ISNULL(CASE @Origen WHEN 2 THEN PAxS_Precio2_Actual WHEN 3 THEN PAxS_Precio3_Actual WHEN 4 THEN PAxS_Precio4_Actual WHEN 5 THEN PAxS_Precio5_Actual WHEN 6 THEN PAxS_Precio6_Actual ELSE PAxS_Precio1_Actual END, 0) * (1 + ISNULL((SELECT X.Politica_Articulo_Monto_Aplicar FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id AND X.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id), @Porcentaje) / 100) ELSE PAxS_Precio6 END,
+           PAxS_Politica_Precio6 = CASE WHEN @Destino = 6 THEN @Politica_Id ELSE PAxS_Politica_Precio6 END,
+           PAxS_Estado = 'P', PAxS_Fecha_Calculo = GETDATE(), PAxS_MensajeError = ''
+     WHERE Emp_Id = @Emp_Id
+       AND ((@Suc_Id <> 0 AND Suc_Id = @Suc_Id)
+            OR (@Suc_Id = 0 AND Suc_Id IN (SELECT S.Suc_Id FROM Precio_Politica_X_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Politica_Id = @Politica_Id)))
+       AND (NOT EXISTS (SELECT 1 FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id)
+            OR Articulo_Id IN (SELECT X.Articulo_Id FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id))
+       AND Articulo_Id NOT IN (SELECT E.Articulo_Id FROM Precio_Politica_X_Articulo_Excepcion E WHERE E.Emp_Id = @Emp_Id AND E.Politica_Id = @Politica_Id)
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Precio1 = CASE WHEN @Destino = 1 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio1 < @Escala_Inicial THEN PAxS_Precio1 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio1 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio1 / @Paso) * @Paso ELSE ROUND(PAxS_Precio1 / @Paso, 0) * @Paso END ELSE PAxS_Precio1 END,
+           PAxS_Precio2 = CASE WHEN @Destino = 2 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio2 < @Escala_Inicial THEN PAxS_Precio2 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio2 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio2 / @Paso) * @Paso ELSE ROUND(PAxS_Precio2 / @Paso, 0) * @Paso END ELSE PAxS_Precio2 END,
+           PAxS_Precio3 = CASE WHEN @Destino = 3 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio3 < @Escala_Inicial THEN PAxS_Precio3 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio3 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio3 / @Paso) * @Paso ELSE ROUND(PAxS_Precio3 / @Paso, 0) * @Paso END ELSE PAxS_Precio3 END,
+           PAxS_Precio4 = CASE WHEN @Destino = 4 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio4 < @Escala_Inicial THEN PAxS_Precio4 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio4 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio4 / @Paso) * @Paso ELSE ROUND(PAxS_Precio4 / @Paso, 0) * @Paso END ELSE PAxS_Precio4 END,
+           PAxS_Precio5 = CASE WHEN @Destino = 5 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio5 < @Escala_Inicial THEN PAxS_Precio5 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio5 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio5 / @Paso) * @Paso ELSE ROUND(PAxS_Precio5 / @Paso, 0) * @Paso END ELSE PAxS_Precio5 END,
+           PAxS_Precio6 = CASE WHEN @Destino = 6 THEN CASE WHEN @Paso <= 0 OR PAxS_Precio6 < @Escala_Inicial THEN PAxS_Precio6 WHEN @Tipo_Redondeo = 'A' THEN CEILING(PAxS_Precio6 / @Paso) * @Paso
+                WHEN @Tipo_Redondeo = 'B' THEN FLOOR(PAxS_Precio6 / @Paso) * @Paso ELSE ROUND(PAxS_Precio6 / @Paso, 0) * @Paso END ELSE PAxS_Precio6 END
+     WHERE Emp_Id = @Emp_Id
+       AND ((@Suc_Id <> 0 AND Suc_Id = @Suc_Id)
+            OR (@Suc_Id = 0 AND Suc_Id IN (SELECT S.Suc_Id FROM Precio_Politica_X_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Politica_Id = @Politica_Id)))
+       AND (NOT EXISTS (SELECT 1 FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id)
+            OR Articulo_Id IN (SELECT X.Articulo_Id FROM Precio_Politica_X_Articulo X WHERE X.Emp_Id = @Emp_Id AND X.Politica_Id = @Politica_Id))
+       AND Articulo_Id NOT IN (SELECT E.Articulo_Id FROM Precio_Politica_X_Articulo_Excepcion E WHERE E.Emp_Id = @Emp_Id AND E.Politica_Id = @Politica_Id)
+    UPDATE Precio_Politica SET Politica_Ult_Calculo = GETDATE() WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+END
+GO
+-- Review of a policy's calculation (TPrecioPolitica.Revisa): a calculated price of the policy below the net cost or above
+-- the maximum price is held back with its reason (PAxS_Estado 'E', PAxS_MensajeError).
+CREATE PROCEDURE dbo.Precio_Politica_Revisa @Emp_Id int, @Suc_Id int, @Politica_Id int, @Manual bit
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Destino int
+    SELECT @Destino = CAST(Politica_Precio_Destino AS int) FROM Precio_Politica WHERE Emp_Id = @Emp_Id AND Politica_Id = @Politica_Id
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_Estado = 'E',
+           PAxS_MensajeError = CASE WHEN CASE @Destino WHEN 2 THEN PAxS_Precio2 WHEN 3 THEN PAxS_Precio3 WHEN 4 THEN PAxS_Precio4 WHEN 5 THEN PAxS_Precio5 WHEN 6 THEN PAxS_Precio6 ELSE PAxS_Precio1 END < ISNULL(PAxS_CostoNeto, 0)
+                                    THEN 'Precio menor al costo' ELSE 'Precio mayor al precio maximo' END
+     WHERE Emp_Id = @Emp_Id AND (@Suc_Id = 0 OR Suc_Id = @Suc_Id) AND PAxS_Estado = 'P'
+       AND CASE @Destino WHEN 2 THEN PAxS_Politica_Precio2 WHEN 3 THEN PAxS_Politica_Precio3 WHEN 4 THEN PAxS_Politica_Precio4 WHEN 5 THEN PAxS_Politica_Precio5 WHEN 6 THEN PAxS_Politica_Precio6 ELSE PAxS_Politica_Precio1 END = @Politica_Id
+       AND (CASE @Destino WHEN 2 THEN PAxS_Precio2 WHEN 3 THEN PAxS_Precio3 WHEN 4 THEN PAxS_Precio4 WHEN 5 THEN PAxS_Precio5 WHEN 6 THEN PAxS_Precio6 ELSE PAxS_Precio1 END < ISNULL(PAxS_CostoNeto, 0)
+            OR (ISNULL(PAxS_PrecioMaximo, 0) > 0 AND CASE @Destino WHEN 2 THEN PAxS_Precio2 WHEN 3 THEN PAxS_Precio3 WHEN 4 THEN PAxS_Precio4 WHEN 5 THEN PAxS_Precio5 WHEN 6 THEN PAxS_Precio6 ELSE PAxS_Precio1 END > PAxS_PrecioMaximo))
 END
 GO

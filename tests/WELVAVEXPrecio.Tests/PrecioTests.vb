@@ -190,4 +190,28 @@ Public Class PrecioTests
         Assert.Equal(900D, CDec(Escalar("Select PAxS_Precio1_Anterior From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
         Assert.Equal("V", CStr(Escalar("Select PAxS_Precio1_Estado From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
     End Sub
+
+    ' The policy raises the origin price in force by its percentage (12.5) into the destination level and rounds it
+    ' up to a multiple of 5: 900 gives 1012.5, then 1015.
+    <Fact>
+    Public Sub PoliticaCalculo_PoneElPrecioDestinoRedondeado()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "K" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Arroz 1kg')", vEmpresa, vArticulo)
+        Escalar("Insert Into Tipo_Redondeo (Emp_Id, Tipo_Redondeo_id, Tipo_Redondeo_Nombre, Tipo_Redondeo_Escala_Inicial, Tipo_Redondeo_Escala_Final, Tipo_Redondeo_Tipo) Values (@p0, 1, 'A 5', 0, 5, 'A')", vEmpresa)
+        Assert.Equal(1015D, New TTipoRedondeo(Conexion()).Comprobar(vEmpresa, 1, 1012.5D))
+        Dim vPolitica = Politica(vEmpresa, "Margen")
+        vPolitica.Col.Tipo_Redondeo_Id = 1
+        Assert.True(vPolitica.Insert(), vPolitica.MSG_Error)
+        Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, 1)", vEmpresa, vPolitica.Col.Politica_Id)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 0).Insert())
+        Assert.True(Precio(vEmpresa, 2, vArticulo, 0).Insert())
+
+        Assert.Equal("", New TPrecioPolitica(Conexion()).Calculo(vEmpresa, 0, vPolitica.Col.Politica_Id))
+        Dim vCalculado = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vCalculado.ListKey(), vCalculado.MSG_Error)
+        Assert.Equal(1015D, vCalculado.Col.PAxS_Precio2)
+        Assert.Equal("P", vCalculado.Col.PAxS_Estado)
+        Assert.Equal(0D, CDec(Escalar("Select PAxS_Precio2 From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 2", vEmpresa)))
+    End Sub
 End Class
