@@ -339,3 +339,88 @@ CREATE TABLE Sugerido_Negociacion_Proveedor (
     Sugerido_Dias_Descuento_Financiero int NULL
 )
 GO
+-- Procedures of 008. Com_Sugerido_Generar: creates a purchase suggestion (TSugerido.Insert) from the
+-- filters the user chose: one line per branch of the list and article of the company sold there that
+-- passes the category, subcategory, house and rotation filters and is bought from the chosen suppliers
+-- (supplier type 1: everything from the distribution centre). Each line carries the branch's stock,
+-- commitments, transit, daily sales, the article's rotation limits and the supplier's cost, pack and
+-- discounts; the quantities are left for Com_Sugerido_Calcular. The header stays GU, its dates and users
+-- filled as the spreadsheet load fills them (TSugerido.Record_Load reads them all).
+CREATE PROCEDURE dbo.Com_Sugerido_Generar @Emp_Id int, @CC_Id int, @Sucursales varchar(max), @Rotacion varchar(50), @Categoria int,
+    @SubCategoria int, @Casas varchar(max), @Tipo_Prov int, @Cedi_Id int, @Proveedores varchar(max), @Consignacion bit,
+    @Redondeo_Dum14 bit, @Parametros varchar(max), @Usuario_Id int, @Incluye_Pedidos_Esp bit, @Tipo_PVD int, @Tipo int,
+    @Incluye_Demandas bit, @Bonificacion_Cubre bit, @Cedi_Recibe int AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Sugerido_Id int
+    SELECT @Sugerido_Id = ISNULL(MAX(Sugerido_ID), 0) + 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id
+    INSERT INTO Sugerido_Encabezado (Emp_ID, Sugerido_ID, Sugerido_Tipo, Centro_Compras, Sugerido_Consignacion, Sugerido_Redondeo_Dum14,
+        Sugerido_Total, Sugerido_Lineas, Sugerido_Estado, Sugerido_Parametros, Sugerido_Usuario_Crea, Sugerido_Fecha_Crea, Sugerido_Usuario_Calcula,
+        Sugerido_Fecha_Calcula, Sugerido_Usuario_Aplica, Sugerido_Fecha_Aplica, Sugerido_Usuario_Anula, Sugerido_Fecha_Anula, Sugerido_Recibe_CEDI,
+        Sugerido_Tipo_PVD, Sugerido_Incluye_Demanda, Sugerido_Incluye_Pedido_Esp, Sugerido_Carga_Excel)
+    VALUES (@Emp_Id, @Sugerido_Id, @Tipo, @CC_Id, @Consignacion, @Redondeo_Dum14, 0, 0, 'GU', @Parametros, @Usuario_Id, GETDATE(), 0,
+        GETDATE(), 0, GETDATE(), 0, GETDATE(), @Cedi_Recibe, @Tipo_PVD, @Incluye_Demandas, @Incluye_Pedidos_Esp, 0)
+    INSERT INTO Sugerido_Detalle (Emp_ID, Sugerido_ID, Linea_ID, Suc_ID, Articulo_ID, Proveedor_ID, Casa_Id, Existencia, Existencia_Sucursal,
+        Existencia_CEDI, Transito, Comprometido, Minimo_Existencia, Maximo_Existencia, Rotacion_EnDias, PromedioVentaDiaria, PVD_Mensual,
+        Sugerido, Cantidad, Cantidad_Minima, Factor_Empaque, Bonificado, Bonificacion_Monto, Costo, Costo_Promedio, Precio_IVI, ProntoPago,
+        Descuento, ABC, Detalle_Pedido_Esp, Detalle_Demanda)
+    SELECT @Emp_Id, @Sugerido_Id, ROW_NUMBER() OVER (ORDER BY S.Suc_Id, A.Articulo_Id), S.Suc_Id, A.Articulo_Id,
+        CASE WHEN @Tipo_Prov = 1 THEN @Cedi_Id ELSE P.Prov_Id END, A.Casa_Id,
+        ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = S.Suc_Id AND B.Articulo_Id = A.Articulo_Id), 0),
+        ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = S.Suc_Id AND B.Articulo_Id = A.Articulo_Id), 0),
+        CASE WHEN @Tipo_Prov = 1 THEN ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Cedi_Id AND B.Articulo_Id = A.Articulo_Id), 0) ELSE 0 END,
+        ISNULL((SELECT SUM(T.Cola_Cantidad) FROM Inv_Cola_Transito T WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = S.Suc_Id AND T.Articulo_Id = A.Articulo_Id), 0),
+        ISNULL((SELECT SUM(B.AxB_Comprometido) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = S.Suc_Id AND B.Articulo_Id = A.Articulo_Id), 0),
+        ISNULL(A.Articulo_Rotacion_Minimo, 0), ISNULL(A.Articulo_Rotacion_Maximo, 0), ISNULL(A.Articulo_Rotacion_Dias, 0),
+        ISNULL((SELECT SUM(B.AxB_Promedio_Diario) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = S.Suc_Id AND B.Articulo_Id = A.Articulo_Id), 0),
+        ISNULL((SELECT SUM(B.AxB_Promedio_Diario) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = S.Suc_Id AND B.Articulo_Id = A.Articulo_Id), 0) * 30,
+        0, 0, ISNULL(A.Articulo_Cantidad_Minima, 0), CASE WHEN ISNULL(P.Prov_Factor_Empaque, 0) > 0 THEN P.Prov_Factor_Empaque ELSE 1 END,
+        0, ISNULL(P.Prov_Bonificacion_Monto, 0), ISNULL(P.Prov_costo, ISNULL(X.AxS_Costo_Actual, 0)), ISNULL(X.AxS_Costo_Actual, 0),
+        ISNULL(X.AxS_Precio1, 0), ISNULL(P.Prov_Desc_Financiero, 0), ISNULL(P.Prov_Desc_Comercial, 0), A.Articulo_ABC, 0, 0
+    FROM (SELECT DISTINCT CAST(value AS int) AS Suc_Id FROM STRING_SPLIT(@Sucursales, ',') WHERE value <> '') S
+    INNER JOIN Articulo_x_Sucursal X ON X.Emp_Id = @Emp_Id AND X.Suc_Id = S.Suc_Id
+    INNER JOIN Articulo A ON A.Emp_Id = X.Emp_Id AND A.Articulo_Id = X.Articulo_Id
+    LEFT JOIN Articulo_x_Proveedor P ON P.Emp_Id = A.Emp_Id AND P.Articulo_Id = A.Articulo_Id
+        AND ((@Tipo_Prov <> 1 AND P.Prov_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Proveedores, ',') WHERE value <> ''))
+          OR (@Tipo_Prov = 1 AND P.Prov_Principal = 1))
+    WHERE ISNULL(A.Articulo_Activo, 1) = 1
+      AND (@Categoria = 0 OR A.Categoria_Id = @Categoria)
+      AND (@SubCategoria = 0 OR A.SubCategoria_Id = @SubCategoria)
+      AND (@Casas = '' OR A.Casa_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Casas, ',') WHERE value <> ''))
+      AND (@Rotacion = '' OR CHARINDEX(ISNULL(A.Articulo_ABC, '-'), @Rotacion) > 0)
+      AND (@Tipo_Prov = 1 OR P.Prov_Id IS NOT NULL)
+END
+GO
+-- Com_Sugerido_Calcular: computes the suggested quantity of each line (TSugerido.Calcular): what the
+-- branch lacks to reach the article's maximum (in days of sale when the rotation is in days; a month of
+-- sales when no maximum is set) from its stock plus transit less commitments, at least the article's
+-- minimum purchase, rounded up to whole packs; the quantity to buy starts as the suggestion. The header
+-- gets the total cost and the lines to buy, and becomes CA (calculated) by the user.
+CREATE PROCEDURE dbo.Com_Sugerido_Calcular @Emp_Id int, @Sugerido_Id int, @Tipo_Prov int, @Cedi_Id int, @Proveedores varchar(max), @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    IF EXISTS (SELECT 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido_Estado IN ('AP', 'AN'))
+        RETURN;
+    UPDATE Sugerido_Detalle SET Sugerido =
+        CASE WHEN (CASE WHEN ISNULL(Maximo_Existencia, 0) = 0 THEN ISNULL(PVD_Mensual, 0)
+                        WHEN Rotacion_EnDias = 1 THEN Maximo_Existencia * ISNULL(PromedioVentaDiaria, 0)
+                        ELSE Maximo_Existencia END)
+                  - (ISNULL(Existencia, 0) + ISNULL(Transito, 0) - ISNULL(Comprometido, 0)) > 0
+             THEN (CASE WHEN ISNULL(Maximo_Existencia, 0) = 0 THEN ISNULL(PVD_Mensual, 0)
+                        WHEN Rotacion_EnDias = 1 THEN Maximo_Existencia * ISNULL(PromedioVentaDiaria, 0)
+                        ELSE Maximo_Existencia END)
+                  - (ISNULL(Existencia, 0) + ISNULL(Transito, 0) - ISNULL(Comprometido, 0))
+             ELSE 0 END
+    WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id
+    UPDATE Sugerido_Detalle SET Sugerido = Cantidad_Minima
+    WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido > 0 AND Sugerido < ISNULL(Cantidad_Minima, 0)
+    UPDATE Sugerido_Detalle SET Sugerido = CEILING(Sugerido / Factor_Empaque) * Factor_Empaque
+    WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido > 0 AND ISNULL(Factor_Empaque, 0) > 0
+    UPDATE Sugerido_Detalle SET Cantidad = Sugerido WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id
+    UPDATE Sugerido_Encabezado SET
+        Sugerido_Total = ISNULL((SELECT SUM(D.Cantidad * ISNULL(D.Costo, 0)) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id), 0),
+        Sugerido_Lineas = (SELECT COUNT(*) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Cantidad > 0),
+        Sugerido_Estado = 'CA', Sugerido_Usuario_Calcula = @Usuario_Id, Sugerido_Fecha_Calcula = GETDATE()
+    WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id
+END
+GO

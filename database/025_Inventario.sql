@@ -2740,3 +2740,157 @@ CREATE TABLE Unidad (
     Unidad_Fec_Actualizacion datetime NULL
 )
 GO
+-- Procedures of 025. Stock lives in Articulo_X_Bodega (AxB_Existencia), costs in Articulo_x_Sucursal;
+-- every stock change of a document is kept in INV_Cola_Existencias_Histo (the movement rows: the
+-- article's purchases read them by Documento_Tipo), and goods on order in Inv_Cola_Transito (a signed
+-- quantity per article, warehouse and document: the transit of an article is their sum).
+-- Inv_Orden_Local_Aplicar: applies a local purchase order (TOrdenLocal.Aplicar): the order's lines go
+-- into transit for its warehouse and the order is marked AP by the applying user.
+CREATE PROCEDURE dbo.Inv_Orden_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado IN ('AP', 'AN', 'RE')
+        RETURN;
+    UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), SUM(ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)), 'LOC', @Orden_Id, 'E'
+    FROM Orden_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    GROUP BY Articulo_Id
+    UPDATE Orden_Local_Encabezado SET Orden_Estado = 'AP', Orden_Fecha_Aplica = GETDATE(), Orden_Usuario_Aplica = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Orden_Local_Anular: annuls a local order (TOrdenLocal.Anular): what an applied order still has in
+-- transit (ordered less received) leaves the transit, and the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Local_Anular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado = 'AN'
+        RETURN;
+    IF @Estado = 'AP'
+    BEGIN
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -SUM(ISNULL(Detalle_Cantidad_Transito, 0)), 'LOC', @Orden_Id, 'S'
+        FROM Orden_Local_Detalle
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Detalle_Cantidad_Transito, 0) > 0
+        GROUP BY Articulo_Id
+        UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = 0
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    END
+    UPDATE Orden_Local_Encabezado SET Orden_Estado = 'AN', Orden_Fecha_Anula = GETDATE(), Orden_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Boleta_Local_Aplicar: applies a local goods receipt (TBoletaLocal.Aplicar). Each article's
+-- received quantity (entered plus bonus) enters the warehouse's stock; the branch cost becomes the
+-- weighted average of the stock held and the receipt's net cost, and the last cost the receipt's;
+-- the movement rows are written (LOC); the order's lines count what was received and, unless the
+-- transit is kept, the received quantity leaves the transit; an order received in full becomes RE.
+-- The receipt goes to the history tables as AP, where applied receipts are read.
+CREATE PROCEDURE dbo.Inv_Boleta_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id bigint, @Orden_Id bigint,
+    @Prov_Id int, @Agencia_Id int, @Usuario_Id int, @Mantener_Transito bit = 0 AS
+BEGIN
+    SET NOCOUNT ON
+    IF NOT EXISTS (SELECT 1 FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+                   AND Boleta_Id = @Boleta_Id AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN', 'PD'))
+        RETURN;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_Local_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_Local_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0), AxS_Costo_Actual),
+        AxS_Ultimo_Costo = (SELECT MAX(D.Detalle_Costo_Neto) FROM Boleta_Local_Detalle D
+                            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                              AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id),
+        AxS_Ultimo_Costo_Dolar = (SELECT MAX(D.Detalle_Costo_Neto_Dolar) FROM Boleta_Local_Detalle D
+                            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                              AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET
+        AxB_Cant_Ult_Compra = (SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Local_Detalle D
+                               WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                                 AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Ult_Compra = GETDATE(), AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + ISNULL(AxB_Cant_Ult_Compra, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), ISNULL(Detalle_Cantidad_Entrada, 0) + ISNULL(Detalle_Bonificacion, 0),
+           Detalle_Costo_Neto, 'LOC', @Boleta_Id, @Prov_Id
+    FROM Boleta_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Orden_Local_Detalle SET
+        Detalle_Recibido = ISNULL(Detalle_Recibido, 0) + (SELECT ISNULL(SUM(D.Detalle_Cantidad_Entrada), 0) FROM Boleta_Local_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Local_Detalle.Articulo_Id),
+        Detalle_Recibido_Bonifica = ISNULL(Detalle_Recibido_Bonifica, 0) + (SELECT ISNULL(SUM(D.Detalle_Bonificacion), 0) FROM Boleta_Local_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Local_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+      AND Detalle_Id = (SELECT MIN(O.Detalle_Id) FROM Orden_Local_Detalle O
+                        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = Orden_Local_Detalle.Articulo_Id)
+    IF @Mantener_Transito = 0
+    BEGIN
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, O.Articulo_Id, GETDATE(),
+               -(SELECT CASE WHEN SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) > ISNULL(O.Detalle_Cantidad_Transito, 0)
+                             THEN ISNULL(O.Detalle_Cantidad_Transito, 0) ELSE SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) END
+                 FROM Boleta_Local_Detalle D
+                 WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = O.Articulo_Id),
+               'BLO', @Boleta_Id, 'S'
+        FROM Orden_Local_Detalle O
+        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND ISNULL(O.Detalle_Cantidad_Transito, 0) > 0
+          AND O.Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+        UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = ISNULL(Detalle_Cantidad_Transito, 0) + ISNULL((SELECT SUM(T.Cola_Cantidad) FROM Inv_Cola_Transito T
+            WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id AND T.Documento_Tipo = 'BLO' AND T.Documento_Id = @Boleta_Id
+              AND T.Articulo_Id = Orden_Local_Detalle.Articulo_Id), 0)
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Detalle_Cantidad_Transito, 0) > 0
+    END
+    IF NOT EXISTS (SELECT 1 FROM Orden_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+                   AND ISNULL(Detalle_Recibido, 0) < ISNULL(Detalle_Cantidad, 0) - ISNULL(Detalle_Cancelado, 0))
+        UPDATE Orden_Local_Encabezado SET Orden_Estado = 'RE' WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND Orden_Estado = 'AP'
+    INSERT INTO Boleta_Local_Encabezado_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Orden_Id, Prov_Id, Agencia_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal,
+        Boleta_Descuento, Boleta_Impuesto, Boleta_Gasto, Boleta_Total, Boleta_Bonificacion_Monto, Boleta_Estado, Boleta_Fecha_Aplica, Boleta_Usuario_Aplica,
+        Boleta_Fecha_Calculo, Boleta_Usuario_Calculo, Boleta_Subtotal_Dolar, Prov_Distribuye, Boleta_Gasto_Externo, Boleta_Gasto_Externo_Prorrateo)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Orden_Id, Prov_Id, Agencia_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal,
+        Boleta_Descuento, Boleta_Impuesto, Boleta_Gasto, Boleta_Total, Boleta_Bonificacion_Monto, 'AP', GETDATE(), @Usuario_Id,
+        Boleta_Fecha_Calculo, Boleta_Usuario_Calculo, Boleta_Subtotal_Dolar, Prov_Distribuye, Boleta_Gasto_Externo, Boleta_Gasto_Externo_Prorrateo
+    FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Local_Detalle_Hist (Detalle_Num_Factura, Emp_Id, Boleta_Id, Articulo_Id, Detalle_Art_Nombre, Detalle_Tipo_Linea, Detalle_Cantidad_Facturada,
+        Detalle_Cantidad_Scaneo, Detalle_Cantidad_Entrada, Detalle_Costo_Bruto, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Impuesto, Detalle_Total, Suc_Id,
+        Bodega_Id, Detalle_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto, Detalle_Cantidad_Pedida, Detalle_Bonificacion, Detalle_Porc_Descuento,
+        Detalle_Porc_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Gasto, Detalle_Gasto_Externo, Detalle_Bonificacion_Monto,
+        Detalle_Costo_Promedio_Inv, Detalle_Ultimo_Costo_Inv, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Bonifica_CalcIV,
+        Detalle_Auditado, Detalle_Bonifica_AfectaCosto, Detalle_Costo_Bruto_Orden, Detalle_Descuento_Orden, Detalle_Impuesto_Orden, Detalle_Impuesto_Bonifica,
+        Detalle_Pronto_Pago, Detalle_Porc_Pronto_Pago, Detalle_Costo_Neto_Dolar, Detalle_Ultimo_Costo_Inv_Dolar)
+    SELECT Detalle_Num_Factura, Emp_Id, Boleta_Id, Articulo_Id, Detalle_Art_Nombre, Detalle_Tipo_Linea, Detalle_Cantidad_Facturada,
+        Detalle_Cantidad_Scaneo, Detalle_Cantidad_Entrada, Detalle_Costo_Bruto, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Impuesto, Detalle_Total, Suc_Id,
+        Bodega_Id, Detalle_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto, Detalle_Cantidad_Pedida, Detalle_Bonificacion, Detalle_Porc_Descuento,
+        Detalle_Porc_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Gasto, Detalle_Gasto_Externo, Detalle_Bonificacion_Monto,
+        Detalle_Costo_Promedio_Inv, Detalle_Ultimo_Costo_Inv, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Bonifica_CalcIV,
+        Detalle_Auditado, Detalle_Bonifica_AfectaCosto, Detalle_Costo_Bruto_Orden, Detalle_Descuento_Orden, Detalle_Impuesto_Orden, Detalle_Impuesto_Bonifica,
+        Detalle_Pronto_Pago, Detalle_Porc_Pronto_Pago, Detalle_Costo_Neto_Dolar, Detalle_Ultimo_Costo_Inv_Dolar
+    FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO

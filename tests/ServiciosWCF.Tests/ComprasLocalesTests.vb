@@ -1,0 +1,139 @@
+Imports System.Data.SqlClient
+Imports Xunit
+Imports ServiciosWCF
+
+''' <summary>
+''' Local purchases through WCFInventario as the site runs them: an order is created and applied (its
+''' goods go into transit), its goods receipt applied (stock, cost and transit move), or the order
+''' annulled (its transit leaves). Company 2260; each test has an article of its own.
+''' </summary>
+Public Class ComprasLocalesTests
+    Implements IClassFixture(Of RegistroInventario)
+
+    Private Const Emp As Integer = 2260
+
+    Private Shared Function Token() As String
+        Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+    End Function
+
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(RegistroMaestro.Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function Tabla(pNombre As String, pValores As Dictionary(Of String, Object)) As DataTable
+        Dim vTabla As New DataTable(pNombre)
+        For Each vValor In pValores
+            vTabla.Columns.Add(vValor.Key, vValor.Value.GetType())
+        Next
+        vTabla.Rows.Add(pValores.Values.ToArray())
+        Return vTabla
+    End Function
+
+    ' An article of its own with 5 in stock at cost 4 in warehouse 2 of branch 1, and supplier 3.
+    Private Shared Function Articulo() As String
+        Dim vArticulo = "OL" & Guid.NewGuid().ToString("N").Substring(0, 10)
+        Escalar("Insert Into Articulo (Emp_Id, Articulo_Id, Articulo_Codigo_Principal, Articulo_Nombre, Articulo_Compuesto, Articulo_Ultimo_costo, Articulo_Decimales, " &
+                "Articulo_DevuelveProveedor, Articulo_Aplica_Lote, Articulo_Vence, Articulo_Dias_Vence, Articulo_Activo) Values (@p0, @p1, @p1, 'Clavo', 0, 4, 0, 1, 0, 0, 0, 1)", Emp, vArticulo)
+        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual, AxS_Precio1, AxS_Activo, AxS_Activo_Venta) Values (@p0, 1, @p1, 4, 9, 1, 1)", Emp, vArticulo)
+        Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 5, 0)", Emp, vArticulo)
+        If CInt(Escalar("Select Count(*) From Proveedor Where Emp_Id = @p0 And Prov_Id = 3", Emp)) = 0 Then
+            Escalar("Insert Into Proveedor (Emp_Id, Prov_Id, Prov_Nombre) Values (@p0, 3, 'Ferreteria')", Emp)
+        End If
+        Return vArticulo
+    End Function
+
+    ' A local order of 10 units at 6 for the article, created and applied; gives its dataset back.
+    Private Shared Function Orden_Aplicada(pLlave As String, pArticulo As String) As DataSet
+        Dim vFecha As New Date(2031, 3, 1)
+        Dim vOrden As New DataSet
+        vOrden.Tables.Add(Tabla("Encabezado", New Dictionary(Of String, Object) From {
+            {"Emp_Id", Emp}, {"Suc_Id", 1}, {"Bodega_Id", 2}, {"Orden_Id", 0L}, {"Prov_Id", 3}, {"Agencia_Id", 1}, {"Orden_Descuento_Global", 0.0},
+            {"Orden_Observacion", ""}, {"Orden_Costo_Bruto", 60.0}, {"Orden_Descuento", 0.0}, {"Orden_Impuesto", 0.0}, {"Orden_Gasto", 0.0},
+            {"Orden_Bonificacion_Monto", 0.0}, {"Orden_Costo_Neto", 60.0}, {"Orden_Estado", "GU"}, {"Orden_Consignacion", False}, {"Orden_Fecha_Crea", vFecha},
+            {"Orden_Usuario_Crea", 1}, {"Orden_Fecha_Aplica", vFecha}, {"Orden_Usuario_Aplica", 1}, {"Orden_Fecha_Anula", vFecha}, {"Orden_Usuario_Anula", 0},
+            {"Orden_Tipo_Transito", "N"}, {"Prov_distribuye", False}, {"Orden_Fecha_Entrada_Estimada", vFecha}, {"Orden_Descuento_Financiero", 0.0},
+            {"Orden_Dias_Descuento_Financiero", 0}}))
+        vOrden.Tables.Add(Tabla("Detalle", New Dictionary(Of String, Object) From {
+            {"Articulo_Id", pArticulo}, {"Detalle_Transito", 1}, {"Detalle_Fecha", vFecha}, {"Detalle_Factor_Empaque", 1.0}, {"Detalle_Cantidad", 10.0},
+            {"Detalle_Cancelado", 0.0}, {"Detalle_Recibido", 0.0}, {"Detalle_Sugerido", 0.0}, {"Detalle_Demanda", 0.0}, {"Detalle_Pedido_Esp", 0.0},
+            {"Detalle_Bonifica", 0.0}, {"Detalle_Factor_Unitario", 1}, {"Detalle_Costo_Bruto", 6.0}, {"Detalle_Porc_Descuento", 0.0}, {"Detalle_Descuento", 0.0},
+            {"Detalle_Costo_Neto", 6.0}, {"Detalle_Porc_Impuesto", 0.0}, {"Detalle_Impuesto", 0.0}, {"Detalle_Gasto", 0.0}, {"Detalle_Bonificacion_Monto", 0.0},
+            {"Detalle_SubTotal_Bruto", 60.0}, {"Detalle_SubTotal_Neto", 60.0}, {"Detalle_Total", 60.0}, {"Detalle_Estado", "GU"}, {"Detalle_Existencia", 5.0},
+            {"Temporada_Cantidad", 0.0}, {"Detalle_Bonifica_CalcIV", False}, {"Detalle_Cantidad_Transito", 0.0}, {"Detalle_Costo_Bruto_Original", 6.0},
+            {"Detalle_Impuesto_Bonifica", 0.0}}))
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Orden_Local_Insert(pLlave, vOrden)
+        Assert.StartsWith("ID:", vRespuesta)
+        vOrden.Tables("Encabezado").Rows(0)("Orden_Id") = CLng(vRespuesta.Substring(3))
+        Assert.Equal("", vServicio.Orden_Local_Aplicar(pLlave, vOrden))
+        Return vOrden
+    End Function
+
+    Private Shared Function Transito(pArticulo As String) As Double
+        Return CDbl(Escalar("Select IsNull(Sum(Cola_Cantidad), 0) From Inv_Cola_Transito Where Emp_Id = @p0 And Suc_Id = 1 And Bodega_Id = 2 And Articulo_Id = @p1", Emp, pArticulo))
+    End Function
+
+    Private Shared Function Estado(pOrden As Long) As String
+        Return CStr(Escalar("Select Orden_Estado From Orden_Local_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1", Emp, pOrden))
+    End Function
+
+    ' Applying an order puts its goods in transit; applying its receipt adds them to the stock, averages
+    ' the cost, takes them out of transit and leaves the order received.
+    <Fact>
+    Public Sub OrdenLocal_AplicadaYRecibida_SumaLaExistencia()
+        Dim vLlave = Token()
+        Dim vArticulo = Articulo()
+        Dim vOrden = Orden_Aplicada(vLlave, vArticulo)
+        Dim vOrdenId = CLng(vOrden.Tables("Encabezado").Rows(0)("Orden_Id"))
+        Assert.Equal("AP", Estado(vOrdenId))
+        Assert.Equal(10.0, Transito(vArticulo))
+
+        Dim vFecha As New Date(2031, 3, 2)
+        Dim vBoleta As New DataSet
+        vBoleta.Tables.Add(Tabla("Encabezado", New Dictionary(Of String, Object) From {
+            {"Emp_Id", Emp}, {"Suc_Id", 1}, {"Bodega_Id", 2}, {"Boleta_Id", 0L}, {"Orden_Id", vOrdenId}, {"Prov_Id", 3}, {"Pedido_Id", 0}, {"Usuario_Id", 1},
+            {"Agencia_Id", 1}, {"Boleta_Subtotal", 60.0}, {"Boleta_Descuento", 0.0}, {"Boleta_Impuesto", 0.0}, {"Boleta_Gasto", 0.0}, {"Boleta_Total", 60.0},
+            {"Boleta_Bonificacion_Monto", 0.0}, {"Boleta_Estado", "GU"}, {"Boleta_Fecha_Aplica", vFecha}, {"Boleta_Usuario_Aplica", 1},
+            {"Boleta_Fecha_Calculo", vFecha}, {"Boleta_Usuario_Calculo", 1}, {"Prov_Distribuye", False}}))
+        vBoleta.Tables.Add(Tabla("Detalle", New Dictionary(Of String, Object) From {
+            {"Detalle_Num_Factura", "F1"}, {"Detalle_Art_Nombre", "Clavo"}, {"Detalle_Tipo_Linea", "N"}, {"Articulo_Id", vArticulo}, {"Detalle_Fecha", vFecha},
+            {"Detalle_Transito", True}, {"Detalle_Bulto", 0.0}, {"Detalle_Cantidad_Pedida", 10.0}, {"Detalle_Cantidad_Entrada", 10.0},
+            {"Detalle_Cantidad_Facturada", 10.0}, {"Detalle_Cantidad_Scaneo", 10.0}, {"Detalle_Bonificacion", 0.0}, {"Detalle_Costo_Bruto", 6.0},
+            {"Detalle_Porc_Descuento", 0.0}, {"Detalle_Descuento", 0.0}, {"Detalle_Costo_Neto", 6.0}, {"Detalle_Porc_Impuesto", 0.0}, {"Detalle_Impuesto", 0.0},
+            {"Detalle_SubTotal_Bruto", 60.0}, {"Detalle_SubTotal_Neto", 60.0}, {"Detalle_Gasto", 0.0}, {"Detalle_Gasto_Externo", 0.0}, {"Detalle_Total", 60.0},
+            {"Detalle_Bonificacion_Monto", 0.0}, {"Detalle_Costo_Promedio_Inv", 4.0}, {"Detalle_Ultimo_Costo_Inv", 4.0}, {"Detalle_Factor_Unidades", 1.0},
+            {"Detalle_Pedido_Esp", 0.0}, {"Detalle_Bonifica_CalcIV", False}, {"Detalle_Bonifica_AfectaCosto", False}, {"Detalle_Costo_Bruto_Orden", 6.0},
+            {"Detalle_Descuento_Orden", 0.0}, {"Detalle_Impuesto_Orden", 0.0}, {"Detalle_Impuesto_Bonifica", 0.0}}))
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Boleta_Local_Insert(vLlave, vBoleta)
+        Assert.StartsWith("ID:", vRespuesta)
+        Dim vBoletaId = CInt(vRespuesta.Substring(3))
+        vBoleta.Tables("Encabezado").Rows(0)("Boleta_Id") = vBoletaId
+        Assert.Equal("", vServicio.Boleta_Local_Aplicar(vLlave, Emp, 1, 2, vBoletaId, CInt(vOrdenId), 3, 1, 1, False, vBoleta))
+
+        Assert.Equal(15.0, vServicio.Articulo_ListKey(vLlave, Emp, 1, 2, vArticulo).Existencia)
+        Assert.Equal((5 * 4 + 10 * 6) / 15.0, CDbl(Escalar("Select AxS_Costo_Actual From Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 1 And Articulo_Id = @p1", Emp, vArticulo)), 6)
+        Assert.Equal(0.0, Transito(vArticulo))
+        Assert.Equal("RE", Estado(vOrdenId))
+        Assert.Equal("AP", vServicio.Boleta_Local_Obtiene_Estado(vLlave, Emp, 1, vBoletaId))
+    End Sub
+
+    ' Annulling an applied order takes what it still had in transit out of the transit.
+    <Fact>
+    Public Sub OrdenLocal_AnuladaDevuelveSuTransito()
+        Dim vLlave = Token()
+        Dim vArticulo = Articulo()
+        Dim vOrdenId = CLng(Orden_Aplicada(vLlave, vArticulo).Tables("Encabezado").Rows(0)("Orden_Id"))
+        Assert.Equal(10.0, Transito(vArticulo))
+        Assert.Equal("", New WCFInventario().Orden_Local_Anular(vLlave, Emp, 1, vOrdenId, 2, 1))
+        Assert.Equal("AN", Estado(vOrdenId))
+        Assert.Equal(0.0, Transito(vArticulo))
+    End Sub
+End Class

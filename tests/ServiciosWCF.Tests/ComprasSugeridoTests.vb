@@ -1,0 +1,58 @@
+Imports System.Data.SqlClient
+Imports WELVAVEX.AccesoTablas
+Imports Xunit
+Imports ServiciosWCF
+
+''' <summary>
+''' The purchase suggestion through WCFCompras as the site runs it: generated from its filters, then
+''' calculated. Company 2261; each run has an article of its own.
+''' </summary>
+Public Class ComprasSugeridoTests
+    Implements IClassFixture(Of RegistroInventario)
+
+    Private Const Emp As Integer = 2261
+
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(RegistroMaestro.Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    ' Branch 1 holds 3 of an article whose maximum is 20 units, bought from supplier 7 in packs of 6 at 5:
+    ' the suggestion generated for supplier 7 and branch 1 has its line, and calculating it suggests the
+    ' 17 missing rounded up to 3 packs, 18, and leaves the suggestion calculated with its total.
+    <Fact>
+    Public Sub Sugerido_GeneradoYCalculado_SugiereLoQueFaltaEnPaquetes()
+        Dim vArticulo = "SG" & Guid.NewGuid().ToString("N").Substring(0, 10)
+        Escalar("Insert Into Articulo (Emp_Id, Articulo_Id, Articulo_Codigo_Principal, Articulo_Nombre, Articulo_Activo, Articulo_Rotacion_Dias, " &
+                "Articulo_Rotacion_Minimo, Articulo_Rotacion_Maximo, Articulo_ABC) Values (@p0, @p1, @p1, 'Tornillo', 1, 0, 5, 20, 'A')", Emp, vArticulo)
+        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual, AxS_Precio1, AxS_Activo, AxS_Activo_Venta) Values (@p0, 1, @p1, 4, 9, 1, 1)", Emp, vArticulo)
+        Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 3, 0)", Emp, vArticulo)
+        Escalar("Insert Into Articulo_x_Proveedor (Emp_Id, Articulo_Id, Prov_Id, Prov_Principal, Prov_costo, Prov_Factor_Empaque) Values (@p0, @p1, 7, 1, 5, 6)", Emp, vArticulo)
+
+        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim vServicio As New WCFCompras()
+        Dim vRespuesta = vServicio.Sugerido_Insert(vLlave, New TRegSugeridoEncabezado With {
+            .Emp_ID = Emp, .Centro_Compras = 1, .Usuario_Crea = 1,
+            .Parametros = "<?xml version=""1.0""?><Sugerido><Empresa Id=""2261""/><CentroCompra Id=""1""/><Sucursales><Sucursal Id=""1""/></Sucursales>" &
+                          "<TipoProveedor Id=""2""><Proveedor Id=""7""/></TipoProveedor></Sugerido>"})
+        Assert.StartsWith("ID:", vRespuesta)
+        Dim vSugeridoId = CInt(vRespuesta.Substring(3))
+        Dim vLinea = "From Sugerido_Detalle Where Emp_ID = @p0 And Sugerido_ID = @p1 And Articulo_ID = @p2"
+        Assert.Equal(3.0, CDbl(Escalar("Select Existencia " & vLinea, Emp, vSugeridoId, vArticulo)))
+        Assert.Equal(7, CInt(Escalar("Select Proveedor_ID " & vLinea, Emp, vSugeridoId, vArticulo)))
+
+        Dim vSugerido = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
+        vSugerido.Usuario_Aplica = 1
+        Assert.Equal("", vServicio.Sugerido_Calcular(vLlave, vSugerido))
+        Assert.Equal(18.0, CDbl(Escalar("Select Cantidad " & vLinea, Emp, vSugeridoId, vArticulo)))
+        Dim vEncabezado = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
+        Assert.Equal("CA", vEncabezado.Estado)
+        Assert.True(vEncabezado.Total >= 18 * 5)
+    End Sub
+End Class
