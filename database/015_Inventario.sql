@@ -1,10 +1,12 @@
 -- Tables of the Inventario services (007 WCFInventario/WCFInventarioAux/WCFHandheld over 015 TInventario)
 -- that no other script creates. SQL Server script; one statement per batch.
 -- Inv_Ajuste_Costo_*: cost adjustments (025 TAjusteCosto); the next Ajuste_Id is the max of header and history.
+-- The insert names neither Consecutivo nor the dates, which Record_Load reads back.
 CREATE TABLE Inv_Ajuste_Costo_Encabezado (
-    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Consecutivo int NULL,
+    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Consecutivo int IDENTITY(1,1) NOT NULL,
     Ajuste_Tipo int NULL, Ajuste_Comentario varchar(500) NULL, Ajuste_Estado varchar(10) NULL,
-    Ajuste_Usuario_Crea int NULL, Ajuste_Fecha_Crea datetime NULL, Ajuste_Usuario_Aplica int NULL, Ajuste_Fecha_Aplica datetime NULL,
+    Ajuste_Usuario_Crea int NULL, Ajuste_Fecha_Crea datetime NULL DEFAULT GETDATE(), Ajuste_Usuario_Aplica int NULL,
+    Ajuste_Fecha_Aplica datetime NULL DEFAULT GETDATE(),
     Ajuste_Costo_Actual float NULL, Ajuste_Costo_Nuevo float NULL, Ajuste_Costo_Diferencia float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Ajuste_Id)
 )

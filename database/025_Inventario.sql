@@ -1548,19 +1548,19 @@ CREATE TABLE INV_Ajuste_Costo_Detalle_Hist (
     Emp_id int NULL,
     Suc_id int NULL,
     Suc_Id_Detalle int NULL,
-    Ajuste_Id int NULL,
+    Ajuste_Id bigint NULL,
     Detalle_Id int NULL,
     Articulo_Id varchar(50) NULL,
     Articulo_Existencia float NULL,
     Detalle_Costo_Actual float NULL,
     Detalle_Costo_Nuevo float NULL,
     Detalle_Diferencia_Costo float NULL,
-    Detalle_Codigo_Hijo varchar(200) NULL,
-    Detalle_Codigo_Padre varchar(200) NULL,
-    Detalle_Hijo_Hereda_Precio float NULL,
-    Detalle_Considera_Existencia float NULL,
+    Detalle_Codigo_Hijo varchar(50) NULL,
+    Detalle_Codigo_Padre varchar(50) NULL,
+    Detalle_Hijo_Hereda_Precio bit NULL,
+    Detalle_Considera_Existencia bit NULL,
     Detalle_Factor_Unitario int NULL,
-    Detalle_Modifica_Precio float NULL
+    Detalle_Modifica_Precio bit NULL
 )
 GO
 -- inv_cola_existencias_histo: first read at TAXBXS.vb.
@@ -2892,5 +2892,43 @@ BEGIN
     FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
     DELETE FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
     DELETE FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- Inv_Ajuste_Costo_Aplicar: applies a cost adjustment (TAjusteCosto.Aplicar): each line's article takes its
+-- new cost in the line's branch (the header's when the line names none), a child code that inherits takes
+-- it divided by its unit factor; the adjustment goes to the history tables as AP by the user, where
+-- applied adjustments are read.
+CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Aplicar @Emp_Id int, @Suc_Id int, @Ajuste_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON
+    IF NOT EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+                   AND ISNULL(Ajuste_Estado, '') <> 'AP')
+        RETURN;
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo) FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id)
+    WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id)
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo / D.Detalle_Factor_Unitario) FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Detalle_Codigo_Hijo = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id AND D.Detalle_Hijo_Hereda_Precio = 1 AND D.Detalle_Factor_Unitario > 0)
+    WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Detalle_Codigo_Hijo = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id AND D.Detalle_Hijo_Hereda_Precio = 1 AND D.Detalle_Factor_Unitario > 0)
+    INSERT INTO Inv_Ajuste_Costo_Encabezado_Hist (Emp_Id, Suc_Id, Ajuste_Id, Consecutivo, Ajuste_Tipo, Ajuste_Comentario, Ajuste_Estado, Ajuste_Usuario_Crea,
+        Ajuste_Fecha_Crea, Ajuste_Usuario_Aplica, Ajuste_Fecha_Aplica, Ajuste_Costo_Actual, Ajuste_Costo_Nuevo, Ajuste_Costo_Diferencia)
+    SELECT Emp_Id, Suc_Id, Ajuste_Id, Consecutivo, Ajuste_Tipo, Ajuste_Comentario, 'AP', Ajuste_Usuario_Crea,
+        Ajuste_Fecha_Crea, @Usuario_Id, GETDATE(), Ajuste_Costo_Actual, Ajuste_Costo_Nuevo, Ajuste_Costo_Diferencia
+    FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    INSERT INTO INV_Ajuste_Costo_Detalle_Hist (Emp_id, Suc_id, Suc_Id_Detalle, Ajuste_Id, Detalle_Id, Articulo_Id, Articulo_Existencia, Detalle_Costo_Actual,
+        Detalle_Costo_Nuevo, Detalle_Diferencia_Costo, Detalle_Codigo_Hijo, Detalle_Codigo_Padre, Detalle_Hijo_Hereda_Precio, Detalle_Considera_Existencia,
+        Detalle_Factor_Unitario, Detalle_Modifica_Precio)
+    SELECT Emp_Id, Suc_Id, Suc_Id_Detalle, Ajuste_Id, Detalle_Id, Articulo_Id, Articulo_Existencia, Detalle_Costo_Actual,
+        Detalle_Costo_Nuevo, Detalle_Diferencia_Costo, Detalle_Codigo_Hijo, Detalle_Codigo_Padre, Detalle_Hijo_Hereda_Precio, Detalle_Considera_Existencia,
+        Detalle_Factor_Unitario, Detalle_Modifica_Precio
+    FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    DELETE FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    DELETE FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
 END
 GO

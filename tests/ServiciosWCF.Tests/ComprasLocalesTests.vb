@@ -3,9 +3,10 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Local purchases through WCFInventario as the site runs them: an order is created and applied (its
-''' goods go into transit), its goods receipt applied (stock, cost and transit move), or the order
-''' annulled (its transit leaves). Company 2260; each test has an article of its own.
+''' Local purchases and cost adjustments through WCFInventario as the site runs them: an order is created
+''' and applied (its goods go into transit), its goods receipt applied (stock, cost and transit move), or
+''' the order annulled (its transit leaves); a cost adjustment applied. Company 2260; each test has an
+''' article of its own.
 ''' </summary>
 Public Class ComprasLocalesTests
     Implements IClassFixture(Of RegistroInventario)
@@ -135,5 +136,26 @@ Public Class ComprasLocalesTests
         Assert.Equal("", New WCFInventario().Orden_Local_Anular(vLlave, Emp, 1, vOrdenId, 2, 1))
         Assert.Equal("AN", Estado(vOrdenId))
         Assert.Equal(0.0, Transito(vArticulo))
+    End Sub
+
+    ' Applying a cost adjustment gives the article its new cost in the branch and leaves it applied.
+    <Fact>
+    Public Sub AjusteCosto_AplicadoCambiaElCosto()
+        Dim vLlave = Token()
+        Dim vArticulo = Articulo()
+        Dim vDetalle As New DataSet
+        vDetalle.Tables.Add(Tabla("Detalle", New Dictionary(Of String, Object) From {
+            {"Suc_Id_Detalle", 1}, {"Articulo_id", vArticulo}, {"Articulo_Existencia", 5.0}, {"Detalle_Costo_Actual", 4.0}, {"Detalle_Costo_Nuevo", 7.0},
+            {"Detalle_Diferencia_Costo", 3.0}, {"Detalle_Codigo_Hijo", ""}, {"Detalle_Codigo_Padre", ""}, {"Detalle_Hijo_Hereda_Precio", False},
+            {"Detalle_Considera_Existencia", False}, {"Detalle_Factor_Unitario", 1}, {"Detalle_Modifica_Precio", False}}))
+        Dim vAjuste As New WELVAVEX.AccesoTablas.TRegAjusteCosto With {.Emp_Id = Emp, .Suc_Id = 1, .Tipo = 1, .Comentario = "Costo", .Estado = "GU",
+            .Usuario_Crea = 1, .Usuario_Aplica = 1, .Costo_Actual = 20, .Costo_Nuevo = 35, .Costo_Diferencia = 15, .Detalle = vDetalle}
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Ajuste_Costo_Insert(vLlave, vAjuste)
+        Assert.StartsWith("ID:", vRespuesta)
+        vAjuste.Ajuste_Id = CLng(vRespuesta.Substring(3))
+        Assert.Equal("", vServicio.Ajuste_Costo_Aplicar(vLlave, vAjuste))
+        Assert.Equal(7.0, CDbl(Escalar("Select AxS_Costo_Actual From Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 1 And Articulo_Id = @p1", Emp, vArticulo)))
+        Assert.Equal("AP", vServicio.Ajuste_Costo_ListKey(vLlave, Emp, 1, vAjuste.Ajuste_Id).Estado)
     End Sub
 End Class
