@@ -351,7 +351,7 @@ CREATE PROCEDURE dbo.Com_Sugerido_Generar @Emp_Id int, @CC_Id int, @Sucursales v
     @Redondeo_Dum14 bit, @Parametros varchar(max), @Usuario_Id int, @Incluye_Pedidos_Esp bit, @Tipo_PVD int, @Tipo int,
     @Incluye_Demandas bit, @Bonificacion_Cubre bit, @Cedi_Recibe int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Sugerido_Id int
     SELECT @Sugerido_Id = ISNULL(MAX(Sugerido_ID), 0) + 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id
     INSERT INTO Sugerido_Encabezado (Emp_ID, Sugerido_ID, Sugerido_Tipo, Centro_Compras, Sugerido_Consignacion, Sugerido_Redondeo_Dum14,
@@ -398,7 +398,7 @@ GO
 -- gets the total cost and the lines to buy, and becomes CA (calculated) by the user.
 CREATE PROCEDURE dbo.Com_Sugerido_Calcular @Emp_Id int, @Sugerido_Id int, @Tipo_Prov int, @Cedi_Id int, @Proveedores varchar(max), @Usuario_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF EXISTS (SELECT 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido_Estado IN ('AP', 'AN'))
         RETURN;
     UPDATE Sugerido_Detalle SET Sugerido =

@@ -213,7 +213,7 @@ CREATE TABLE Boleta_CEDI_Detalle (
     Detalle_Costo_Neto float NULL,
     Detalle_Costo_Neto_Dolar float NULL,
     Detalle_Tipo_Cambio money NULL,
-    Detalle_Cantidad_Recibida money NULL
+    Detalle_Cantidad_Recibida float NULL
 )
 GO
 -- Boleta_CEDI_Detalle_Hist: first read at TBoletaCedi.vb.
@@ -230,8 +230,10 @@ CREATE TABLE Boleta_CEDI_Detalle_Hist (
     Detalle_Descuento float NULL,
     Detalle_Impuesto float NULL,
     Detalle_Costo_Neto float NULL,
-    Detalle_Cantidad_Recibida money NULL,
-    Detalle_Cantidad float NULL
+    Detalle_Cantidad_Recibida float NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Costo_Neto_Dolar float NULL,
+    Detalle_Tipo_Cambio money NULL
 )
 GO
 -- Boleta_Cedi_Detalle_Lote: first read at TBoletaCedi.vb.
@@ -283,7 +285,10 @@ CREATE TABLE Boleta_CEDI_Encabezado_Hist (
     Boleta_Costo_Neto float NULL,
     Boleta_Estado varchar(200) NULL,
     Prov_distribuye bit NULL,
-    Boleta_Cedi_Observacion varchar(200) NULL
+    Boleta_Cedi_Observacion varchar(200) NULL,
+    Consecutivo int NULL,
+    Boleta_Fecha_Recibe_Prov datetime NULL,
+    Boleta_Costo_Neto_Dolar float NULL
 )
 GO
 -- Boleta_Exterior_Detalle: first read at TBoletaExterior.7.vb.
@@ -419,7 +424,9 @@ CREATE TABLE Boleta_Exterior_Encabezado_Hist (
     Boleta_Usuario_Aplica int NULL,
     Boleta_Fecha_Anula datetime NULL,
     Boleta_Usuario_Anula int NULL,
-    Boleta_Subtotal_Dolar float NULL
+    Boleta_Subtotal_Dolar float NULL,
+    Orden_Id int NULL,
+    Prov_id int NULL
 )
 GO
 -- Boleta_Local_Detalle: first read at TBoletaLocal.14.vb.
@@ -2136,7 +2143,7 @@ CREATE TABLE Inv_Nota_Credito_Detalle (
     Nota_Id int NULL,
     Detalle_Costo_Nuevo float NULL,
     Detalle_Valor_Disminuir float NULL,
-    Detalle_Modifica_Precio float NULL,
+    Detalle_Modifica_Precio bit NULL,
     Articulo_Id varchar(50) NULL,
     Detalle_Id int NULL,
     Detalle_Existencia float NULL,
@@ -2562,9 +2569,9 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Transito bit NULL,
     Detalle_Fecha datetime NULL,
     Detalle_Sugerido float NULL,
-    Detalle_Despachado varchar(200) NULL,
-    Detalle_Despachado_Consig varchar(200) NULL,
-    Detalle_Despachado_Firme varchar(200) NULL,
+    Detalle_Despachado float NULL,
+    Detalle_Despachado_Consig float NULL,
+    Detalle_Despachado_Firme float NULL,
     Detalle_Precio_Unitario money NULL,
     Detalle_Costo_Bruto float NULL,
     Detalle_Descuento float NULL,
@@ -2575,7 +2582,7 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Sugerido_Diferencia float NULL,
     Detalle_Existencia float NULL,
     Detalle_PromedioVentaDiaria float NULL,
-    Detalle_Rotacion_EnDias varchar(200) NULL,
+    Detalle_Rotacion_EnDias bit NULL,
     Detalle_Minimo_Existencia float NULL,
     Detalle_Maximo_Existencia float NULL,
     Detalle_Cantidad_Minima float NULL,
@@ -2584,7 +2591,7 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Comprometido float NULL,
     Detalle_Demanda float NULL,
     Detalle_Pedido_Esp float NULL,
-    AxC_Rotacion_Dias varchar(200) NULL,
+    AxC_Rotacion_Dias bit NULL,
     AxC_Rotacion_Maximo float NULL,
     Cedi_Id int NULL
 )
@@ -2748,7 +2755,7 @@ GO
 -- into transit for its warehouse and the order is marked AP by the applying user.
 CREATE PROCEDURE dbo.Inv_Orden_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Estado varchar(10)
     SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
     IF @Estado IS NULL OR @Estado IN ('AP', 'AN', 'RE')
@@ -2768,7 +2775,7 @@ GO
 -- transit (ordered less received) leaves the transit, and the order is marked AN by the user.
 CREATE PROCEDURE dbo.Inv_Orden_Local_Anular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Estado varchar(10)
     SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
     IF @Estado IS NULL OR @Estado = 'AN'
@@ -2796,7 +2803,7 @@ GO
 CREATE PROCEDURE dbo.Inv_Boleta_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id bigint, @Orden_Id bigint,
     @Prov_Id int, @Agencia_Id int, @Usuario_Id int, @Mantener_Transito bit = 0 AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF NOT EXISTS (SELECT 1 FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
                    AND Boleta_Id = @Boleta_Id AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN', 'PD'))
         RETURN;
@@ -2900,7 +2907,7 @@ GO
 -- applied adjustments are read.
 CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Aplicar @Emp_Id int, @Suc_Id int, @Ajuste_Id bigint, @Usuario_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF NOT EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
                    AND ISNULL(Ajuste_Estado, '') <> 'AP')
         RETURN;
@@ -2930,5 +2937,282 @@ BEGIN
     FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
     DELETE FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
     DELETE FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+END
+GO
+-- Inv_Orden_Exterior_Aplicar: applies a foreign purchase order (TOrdenExterior.Aplicar): its lines go into
+-- transit for its warehouse (EXT, the order's number) and the order is marked AP by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado IN ('AP', 'AN')
+        RETURN;
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), SUM(ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)), 'EXT', @Orden_Id, 'E'
+    FROM Orden_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    GROUP BY Articulo_Id
+    UPDATE Orden_Exterior_Encabezado SET Orden_Estado = 'AP', Orden_Fecha_Aplica = GETDATE(), Orden_Usuario_Aplica = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Orden_Exterior_Reversa_Transitos: finishes a foreign order (TOrdenExterior.Finalizar_Orden): what it
+-- still has in transit (its EXT and OAF rows) leaves the transit.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Reversa_Transitos @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -SUM(Cola_Cantidad), 'EXT', @Orden_Id, 'S'
+    FROM Inv_Cola_Transito
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Documento_Id = @Orden_Id AND Documento_Tipo IN ('EXT', 'OAF')
+    GROUP BY Articulo_Id
+    HAVING SUM(Cola_Cantidad) > 0
+END
+GO
+-- Inv_Orden_Exterior_Anular: annuls a foreign order (TOrdenExterior.Anular): its remaining transit leaves and
+-- the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Anular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Orden_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Orden_Estado, '') <> 'AN')
+        RETURN;
+    EXEC dbo.Inv_Orden_Exterior_Reversa_Transitos @Emp_Id, @Suc_Id, @Bodega_Id, @Orden_Id
+    UPDATE Orden_Exterior_Encabezado SET Orden_Estado = 'AN', Orden_Fecha_Anula = GETDATE(), Orden_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Boleta_Exterior_Aplicar: applies a foreign goods receipt (TBoletaExterior.Aplicar). Each article's
+-- quantity (plus bonus) enters the warehouse (firm or consignment stock); the branch cost becomes the
+-- weighted average with the unit cost of the import costing (the receipt's net cost where the costing has
+-- none), the last cost that one (in dollars at the rate given); movement rows EXT; the order's lines count
+-- what was received and, unless kept, it leaves the order's transit. The receipt goes to history as AP.
+CREATE PROCEDURE dbo.Inv_Boleta_Exterior_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Calculo_Id int, @Prov_Id int,
+    @Consignacion bit, @Usuario_Id int, @Tipo_Cambio float, @Mantener_Transito bit = 0 AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Orden_Id int
+    IF NOT EXISTS (SELECT 1 FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+                   AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Orden_Id = Orden_Id FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Exterior_Detalle SET Detalle_Costo_Neto = (SELECT MAX(C.Detalle_Costo_Unitario) FROM Calculo_Detalle C
+            WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id AND C.Calculo_Id = @Calculo_Id AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+      AND EXISTS (SELECT 1 FROM Calculo_Detalle C WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id AND C.Calculo_Id = @Calculo_Id
+                  AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id AND C.Detalle_Costo_Unitario > 0)
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_Exterior_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_Exterior_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_Exterior_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Exterior_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0),
+            AxS_Costo_Actual),
+        AxS_Ultimo_Costo = (SELECT MAX(D.Detalle_Costo_Neto) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id),
+        AxS_Ultimo_Costo_Dolar = (SELECT MAX(D.Detalle_Costo_Neto) / NULLIF(@Tipo_Cambio, 0) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET
+        AxB_Cant_Ult_Compra = (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Ult_Compra = GETDATE(), AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + ISNULL(AxB_Cant_Ult_Compra, 0),
+        AxB_Existencia_Consignacion = ISNULL(AxB_Existencia_Consignacion, 0) + CASE WHEN @Consignacion = 1 THEN ISNULL(AxB_Cant_Ult_Compra, 0) ELSE 0 END,
+        AxB_Existencia_Firme = ISNULL(AxB_Existencia_Firme, 0) + CASE WHEN @Consignacion = 1 THEN 0 ELSE ISNULL(AxB_Cant_Ult_Compra, 0) END
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonificacion, 0), Detalle_Costo_Neto, 'EXT', @Boleta_Id, @Prov_Id
+    FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Orden_Exterior_Detalle SET Detalle_Recibido = ISNULL(Detalle_Recibido, 0) + (SELECT ISNULL(SUM(D.Detalle_Cantidad), 0) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+      AND Detalle_Id = (SELECT MIN(O.Detalle_Id) FROM Orden_Exterior_Detalle O
+                        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = Orden_Exterior_Detalle.Articulo_Id)
+    IF @Mantener_Transito = 0
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, T.Articulo_Id, GETDATE(),
+               -(SELECT CASE WHEN SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) > SUM(T.Cola_Cantidad) THEN SUM(T.Cola_Cantidad)
+                             ELSE SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) END
+                 FROM Boleta_Exterior_Detalle D
+                 WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = T.Articulo_Id),
+               'EXT', @Orden_Id, 'S'
+        FROM Inv_Cola_Transito T
+        WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id AND T.Documento_Id = @Orden_Id AND T.Documento_Tipo IN ('EXT', 'OAF')
+          AND T.Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+        GROUP BY T.Articulo_Id
+        HAVING SUM(T.Cola_Cantidad) > 0
+    INSERT INTO Boleta_Exterior_Encabezado_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Calculo_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal, Boleta_Descuento,
+        Boleta_Impuesto, Boleta_Total, Boleta_Estado, Boleta_Fecha_Aplica, Boleta_Usuario_Aplica, Boleta_Fecha_Anula, Boleta_Usuario_Anula, Boleta_Subtotal_Dolar, Orden_Id, Prov_id)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Calculo_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal, Boleta_Descuento,
+        Boleta_Impuesto, Boleta_Total, 'AP', GETDATE(), @Usuario_Id, Boleta_Fecha_Anula, Boleta_Usuario_Anula, Boleta_Subtotal_Dolar, Orden_Id, Prov_id
+    FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Exterior_Detalle_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto,
+        Detalle_Cantidad, Detalle_Cantidad_Calculo, Detalle_Bonificacion, Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto,
+        Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Total, Detalle_Costo_Promedio_Inv, Detalle_Costo_Neto_Dolar,
+        Detalle_Ultimo_Costo_Inv_Dolar, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Ultimo_Costo_Inv)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto,
+        Detalle_Cantidad, Detalle_Cantidad_Calculo, Detalle_Bonificacion, Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto,
+        Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Total, Detalle_Costo_Promedio_Inv, Detalle_Costo_Neto_Dolar,
+        Detalle_Ultimo_Costo_Inv_Dolar, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Ultimo_Costo_Inv
+    FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- Inv_Pedido_Aplicar: applies a branch's order to its distribution centre (TPedido.Aplicar): the ordered
+-- quantities are committed in the centre's warehouse and the order is marked AP.
+CREATE PROCEDURE dbo.Inv_Pedido_Aplicar @Emp_Id int, @Suc_Id int, @Cedi_Id int, @Bodega_Cedi int, @Pedido_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND ISNULL(Pedido_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Cedi_Id, @Bodega_Cedi, D.Articulo_Id, 0, 0, 1 FROM Pedido_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Cedi_Id AND B.Bodega_Id = @Bodega_Cedi AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) + (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Pedido_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Cedi
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Pedido_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id)
+    UPDATE Pedido_Encabezado SET Pedido_Estado = 'AP', Pedido_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+END
+GO
+-- Inv_Pedido_Anular: annuls a branch's order (TPedido.Anular): an applied order releases what it committed
+-- in the centre's warehouse; the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Pedido_Anular @Emp_Id int, @Suc_Id int, @Cedi_Id int, @Bodega_Cedi int, @Pedido_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Pedido_Estado FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    IF @Estado IS NULL OR @Estado = 'AN'
+        RETURN;
+    IF @Estado = 'AP'
+        UPDATE Articulo_X_Bodega SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) - (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Pedido_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id)
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Cedi
+          AND Articulo_Id IN (SELECT D.Articulo_Id FROM Pedido_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id)
+    UPDATE Pedido_Encabezado SET Pedido_Estado = 'AN', Pedido_Fecha_Anula = GETDATE(), Pedido_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+END
+GO
+-- INV_Dev_Proveedor_Aplicar: applies a return to a supplier (TDevolucionProveedor.Aplicar): the returned
+-- quantities leave the warehouse's stock (movement rows DEV) and the return is marked AP by the user.
+CREATE PROCEDURE dbo.INV_Dev_Proveedor_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Devolucion_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Prov_Id int
+    IF NOT EXISTS (SELECT 1 FROM Inv_Dev_Proveedor_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+                   AND Devolucion_Id = @Devolucion_Id AND ISNULL(Devolucion_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Prov_Id = Proveedor_Id FROM Inv_Dev_Proveedor_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) - (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Inv_Dev_Proveedor_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Devolucion_Id = @Devolucion_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Dev_Proveedor_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Devolucion_Id = @Devolucion_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -ISNULL(Detalle_Cantidad, 0), Detalle_Costo_Neto, 'DEV', @Devolucion_Id, @Prov_Id
+    FROM Inv_Dev_Proveedor_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+    UPDATE Inv_Dev_Proveedor_Encabezado SET Devolucion_Estado = 'AP', Devolucion_Usuario_Aplica = @Usuario_Id, Devolucion_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+END
+GO
+-- Inv_Nota_Credito_Aplicar: applies a supplier's credit note on costs (TNotaCreditoEncabezado): each line's
+-- article takes its new cost in the note's branch (every branch when the note names none); the note is
+-- marked AP by the user.
+CREATE PROCEDURE dbo.Inv_Nota_Credito_Aplicar @Emp_Id int, @Nota_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Suc_Id int
+    IF NOT EXISTS (SELECT 1 FROM Inv_Nota_Credito_Encabezado WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id AND ISNULL(Nota_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Suc_Id = ISNULL(Suc_Id, 0) FROM Inv_Nota_Credito_Encabezado WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo) FROM Inv_Nota_Credito_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Nota_Id = @Nota_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND (@Suc_Id = 0 OR Suc_Id = @Suc_Id)
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Nota_Credito_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Nota_Id = @Nota_Id)
+    UPDATE Inv_Nota_Credito_Encabezado SET Nota_Estado = 'AP', Nota_Usuario_Aplica = @Usuario_Id, Nota_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id
+END
+GO
+-- Inv_Boleta_Cedi_Aplicar: applies the receipt of goods sent by the distribution centre (TBoletaCedi): the
+-- received quantities enter the branch's warehouse at the receipt's cost (weighted into the branch cost;
+-- movement rows CED), the dispatch is dated received and the receipt goes to history as AP.
+CREATE PROCEDURE dbo.Inv_Boleta_Cedi_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cedi_Id int, @Boleta_Id int, @Pedido_Id int, @SubPedido_Id int,
+    @Tipo_Cambio float AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+                   AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    UPDATE Boleta_CEDI_Detalle SET Detalle_Cantidad_Recibida = Detalle_Cantidad
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Detalle_Cantidad_Recibida IS NULL
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_CEDI_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_CEDI_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id
+                AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(D.Detalle_Cantidad_Recibida * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_CEDI_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(D.Detalle_Cantidad_Recibida) FROM Boleta_CEDI_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0),
+            AxS_Costo_Actual),
+        AxS_Costo_Actual_Dolar = AxS_Costo_Actual / NULLIF(@Tipo_Cambio, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_CEDI_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + (SELECT SUM(D.Detalle_Cantidad_Recibida) FROM Boleta_CEDI_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_CEDI_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), Detalle_Cantidad_Recibida, Detalle_Costo_Neto, 'CED', @Boleta_Id, @Cedi_Id
+    FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Inv_Despacho_Encabezado SET Desp_Fecha_Recibido = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND SubPedido_Id = @SubPedido_Id
+    INSERT INTO Boleta_CEDI_Encabezado_Hist (Boleta_Id, Emp_Id, Suc_Id, Bodega_Id, Cedi_Id, Pedido_Id, SubPedido_Id, Guia_Id, Boleta_Usuario_Crea, Boleta_Fecha_Crea,
+        Boleta_Usuario_Aplica, Boleta_Fecha_Aplica, Boleta_Costo_Bruto, Boleta_Descuento, Boleta_Impuesto, Boleta_Costo_Neto, Boleta_Estado, Prov_distribuye,
+        Boleta_Cedi_Observacion, Consecutivo, Boleta_Fecha_Recibe_Prov, Boleta_Costo_Neto_Dolar)
+    SELECT Boleta_Id, Emp_Id, Suc_Id, Bodega_Id, Cedi_Id, Pedido_Id, SubPedido_Id, Guia_Id, Boleta_Usuario_Crea, Boleta_Fecha_Crea,
+        Boleta_Usuario_Aplica, GETDATE(), Boleta_Costo_Bruto, Boleta_Descuento, Boleta_Impuesto, Boleta_Costo_Neto, 'AP', Prov_distribuye,
+        Boleta_Cedi_Observacion, Consecutivo, Boleta_Fecha_Recibe_Prov, Boleta_Costo_Neto_Dolar
+    FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_CEDI_Detalle_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Costo_Bruto,
+        Detalle_Descuento, Detalle_Impuesto, Detalle_Costo_Neto, Detalle_Cantidad_Recibida, Detalle_Cantidad, Detalle_Costo_Neto_Dolar, Detalle_Tipo_Cambio)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Costo_Bruto,
+        Detalle_Descuento, Detalle_Impuesto, Detalle_Costo_Neto, Detalle_Cantidad_Recibida, Detalle_Cantidad, Detalle_Costo_Neto_Dolar, Detalle_Tipo_Cambio
+    FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
 END
 GO
