@@ -3216,3 +3216,253 @@ BEGIN
     DELETE FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
 END
 GO
+-- INV_Boleta_Local_Calcular: calculates a local goods receipt (TBoletaLocal.Calcular): each line's amounts
+-- from its entered quantity and costs, the header's totals, the differences against the order (what was
+-- ordered and at what cost, kept in Inv_Entrada_Diferencia as LOCAL), and the user and date of the
+-- calculation; returns the articles entered on more than one line (the caller's "Duplicadas").
+CREATE PROCEDURE dbo.INV_Boleta_Local_Calcular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Orden_Id int, @Prov_Id int,
+    @Agencia_Id int, @Tipo_Diferencia int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Boleta_Local_Detalle SET
+        Detalle_SubTotal_Bruto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0),
+        Detalle_Descuento = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * ISNULL(Detalle_Porc_Descuento, 0) / 100,
+        Detalle_Costo_Neto = ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_SubTotal_Neto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_Impuesto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * ISNULL(Detalle_Porc_Impuesto, 0) / 100,
+        Detalle_Total = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * (1 + ISNULL(Detalle_Porc_Impuesto, 0) / 100)
+            + ISNULL(Detalle_Gasto, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Local_Encabezado SET
+        Boleta_Subtotal = ISNULL((SELECT SUM(D.Detalle_SubTotal_Bruto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Descuento = ISNULL((SELECT SUM(D.Detalle_Descuento) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Impuesto = ISNULL((SELECT SUM(D.Detalle_Impuesto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Gasto = ISNULL((SELECT SUM(D.Detalle_Gasto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Bonificacion_Monto = ISNULL((SELECT SUM(D.Detalle_Bonificacion_Monto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Total = ISNULL((SELECT SUM(D.Detalle_Total) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Fecha_Calculo = GETDATE(), Boleta_Usuario_Calculo = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Inv_Entrada_Diferencia WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'LOCAL'
+    INSERT INTO Inv_Entrada_Diferencia (Emp_Id, Suc_Id, Bodega_Id, Orden_Id, Boleta_Id, Articulo_Id, Boleta_Art_Nombre, Prov_Id, Agencia_Id, Orden_Cantidad,
+        Orden_Costo_Neto, Factura_Cantidad, Boleta_Cantidad, Boleta_Costo_Neto, Boleta_Scaneo, Detalle_Faltante, Detalle_Devolucion, Detalle_Dif_Costo, Tipo_Id,
+        Boleta_Bonificacion, Boleta_Costo_Bruto, Boleta_Descuento)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, @Orden_Id, @Boleta_Id, D.Articulo_Id, D.Detalle_Art_Nombre, @Prov_Id, @Agencia_Id, ISNULL(O.Detalle_Cantidad, 0),
+        ISNULL(O.Detalle_Costo_Neto, 0), D.Detalle_Cantidad_Facturada, D.Detalle_Cantidad_Entrada, D.Detalle_Costo_Neto, D.Detalle_Cantidad_Scaneo,
+        CASE WHEN ISNULL(O.Detalle_Cantidad, 0) > ISNULL(D.Detalle_Cantidad_Entrada, 0) THEN ISNULL(O.Detalle_Cantidad, 0) - ISNULL(D.Detalle_Cantidad_Entrada, 0) ELSE 0 END,
+        CASE WHEN ISNULL(D.Detalle_Cantidad_Entrada, 0) > ISNULL(O.Detalle_Cantidad, 0) THEN ISNULL(D.Detalle_Cantidad_Entrada, 0) - ISNULL(O.Detalle_Cantidad, 0) ELSE 0 END,
+        ISNULL(D.Detalle_Costo_Neto, 0) - ISNULL(O.Detalle_Costo_Neto, 0), 'LOCAL', D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento
+    FROM Boleta_Local_Detalle D
+    LEFT JOIN Orden_Local_Detalle O ON O.Emp_Id = D.Emp_Id AND O.Suc_Id = D.Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND (ISNULL(O.Detalle_Cantidad, 0) <> ISNULL(D.Detalle_Cantidad_Entrada, 0) OR ISNULL(O.Detalle_Costo_Neto, 0) <> ISNULL(D.Detalle_Costo_Neto, 0));
+    SELECT Articulo_Id, COUNT(*) AS Lineas, SUM(Detalle_Cantidad_Entrada) AS Cantidad
+    FROM Boleta_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    GROUP BY Articulo_Id
+    HAVING COUNT(*) > 1
+END
+GO
+-- INV_Boleta_Exterior_Calcular: calculates a foreign goods receipt (TBoletaExterior.Calcular): each line's
+-- amounts from its quantity and costs, the header's totals, and the differences against the quantities of
+-- the import costing (Inv_Entrada_Diferencia, EXTERIOR).
+CREATE PROCEDURE dbo.INV_Boleta_Exterior_Calcular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Calculo_Id int, @Tipo_Diferencia int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Boleta_Exterior_Detalle SET
+        Detalle_SubTotal_Bruto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0),
+        Detalle_Descuento = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * ISNULL(Detalle_Porc_Descuento, 0) / 100,
+        Detalle_Costo_Neto = ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_SubTotal_Neto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_Impuesto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * ISNULL(Detalle_Porc_Impuesto, 0) / 100,
+        Detalle_Total = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * (1 + ISNULL(Detalle_Porc_Impuesto, 0) / 100),
+        Detalle_Cantidad_Calculo = (SELECT SUM(C.Detalle_Cantidad) FROM Calculo_Detalle C WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id
+            AND C.Calculo_Id = @Calculo_Id AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Exterior_Encabezado SET
+        Boleta_Subtotal = ISNULL((SELECT SUM(D.Detalle_SubTotal_Bruto) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Descuento = ISNULL((SELECT SUM(D.Detalle_Descuento) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Impuesto = ISNULL((SELECT SUM(D.Detalle_Impuesto) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Total = ISNULL((SELECT SUM(D.Detalle_Total) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Inv_Entrada_Diferencia WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'EXTERIOR'
+    INSERT INTO Inv_Entrada_Diferencia (Emp_Id, Suc_Id, Bodega_Id, Orden_Id, Boleta_Id, Articulo_Id, Orden_Cantidad, Boleta_Cantidad, Boleta_Costo_Neto,
+        Detalle_Faltante, Detalle_Devolucion, Tipo_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, @Calculo_Id, @Boleta_Id, Articulo_Id, ISNULL(Detalle_Cantidad_Calculo, 0), Detalle_Cantidad, Detalle_Costo_Neto,
+        CASE WHEN ISNULL(Detalle_Cantidad_Calculo, 0) > ISNULL(Detalle_Cantidad, 0) THEN ISNULL(Detalle_Cantidad_Calculo, 0) - ISNULL(Detalle_Cantidad, 0) ELSE 0 END,
+        CASE WHEN ISNULL(Detalle_Cantidad, 0) > ISNULL(Detalle_Cantidad_Calculo, 0) THEN ISNULL(Detalle_Cantidad, 0) - ISNULL(Detalle_Cantidad_Calculo, 0) ELSE 0 END, 'EXTERIOR'
+    FROM Boleta_Exterior_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND ISNULL(Detalle_Cantidad_Calculo, 0) <> ISNULL(Detalle_Cantidad, 0)
+END
+GO
+-- INV_Calculo_Impt_Autorizar: authorises an import costing (TOrdenCalculo): the costing is marked AU with the
+-- authorising user and date.
+CREATE PROCEDURE dbo.INV_Calculo_Impt_Autorizar @Emp_Id int, @Suc_Id int, @Calculo_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Calculo_Encabezado SET Calculo_Estado = 'AU', Calculo_Usuario_Autoriza = @Usuario_Id, Calculo_Fecha_Autoriza = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Calculo_Id = @Calculo_Id AND ISNULL(Calculo_Estado, '') NOT IN ('AP', 'AN')
+END
+GO
+-- Inv_Calculo_Precios_Aplicar: applies the prices calculated for an import costing (TCalculoPreciosExt): each
+-- article takes the final prices 1 to 6 of its line in the branch (a price left at 0 keeps the current one).
+CREATE PROCEDURE dbo.Inv_Calculo_Precios_Aplicar @Emp_Id int, @Suc_Id int, @Calculo_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Precio1 = ISNULL((SELECT MAX(P.Detalle_Precio_Final1) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final1 > 0), AxS_Precio1),
+        AxS_Precio2 = ISNULL((SELECT MAX(P.Detalle_Precio_Final2) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final2 > 0), AxS_Precio2),
+        AxS_Precio3 = ISNULL((SELECT MAX(P.Detalle_Precio_Final3) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final3 > 0), AxS_Precio3),
+        AxS_Precio4 = ISNULL((SELECT MAX(P.Detalle_Precio_Final4) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final4 > 0), AxS_Precio4),
+        AxS_Precio5 = ISNULL((SELECT MAX(P.Detalle_Precio_Final5) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final5 > 0), AxS_Precio5),
+        AxS_Precio6 = ISNULL((SELECT MAX(P.Detalle_Precio_Final6) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final6 > 0), AxS_Precio6)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT P.Articulo_Id FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id)
+END
+GO
+-- Inv_Calculo_Precios_Local_Aplicar: applies the prices calculated for a local receipt (TCalculoPreciosLocal):
+-- each article takes the final prices 1 to 6 of its line in the branch (0 keeps the current one); the
+-- lines are marked AP.
+CREATE PROCEDURE dbo.Inv_Calculo_Precios_Local_Aplicar @Emp_Id int, @Suc_Id int, @Boleta_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Precio1 = ISNULL((SELECT MAX(P.Detalle_Precio_Final1) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final1 > 0), AxS_Precio1),
+        AxS_Precio2 = ISNULL((SELECT MAX(P.Detalle_Precio_Final2) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final2 > 0), AxS_Precio2),
+        AxS_Precio3 = ISNULL((SELECT MAX(P.Detalle_Precio_Final3) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final3 > 0), AxS_Precio3),
+        AxS_Precio4 = ISNULL((SELECT MAX(P.Detalle_Precio_Final4) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final4 > 0), AxS_Precio4),
+        AxS_Precio5 = ISNULL((SELECT MAX(P.Detalle_Precio_Final5) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final5 > 0), AxS_Precio5),
+        AxS_Precio6 = ISNULL((SELECT MAX(P.Detalle_Precio_Final6) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final6 > 0), AxS_Precio6)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT P.Articulo_Id FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id)
+    UPDATE Boleta_Local_Detalle_Precios SET Detalle_Estado = 'AP' WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- INV_Movimiento_Verificar_Disp: the lines of an inventory movement whose quantity exceeds the stock of its
+-- warehouse (the caller's "Articulos", shaped as its ExistenciasNegativas).
+CREATE PROCEDURE dbo.INV_Movimiento_Verificar_Disp @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Mov_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT D.Emp_Id, D.Suc_Id, D.Bodega_Id, D.Mov_Id, D.Articulo_Id, A.Articulo_Nombre, ISNULL(B.AxB_Existencia, 0) AS Existencia_Actual,
+           SUM(D.Detalle_Cantidad) AS Cantidad_Ajuste
+    FROM Mov_Inventario_Detalle D
+    INNER JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Articulo_X_Bodega B ON B.Emp_Id = D.Emp_Id AND B.Suc_Id = D.Suc_Id AND B.Bodega_Id = D.Bodega_Id AND B.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Mov_Id = @Mov_Id
+    GROUP BY D.Emp_Id, D.Suc_Id, D.Bodega_Id, D.Mov_Id, D.Articulo_Id, A.Articulo_Nombre, B.AxB_Existencia
+    HAVING SUM(D.Detalle_Cantidad) > ISNULL(B.AxB_Existencia, 0)
+END
+GO
+-- DemeExistenciaxArticulo: an article's stock in each warehouse of the branches of the same type as the given one.
+CREATE PROCEDURE dbo.DemeExistenciaxArticulo @Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT S.Suc_Id, S.Suc_Nombre, B.Bodega_Id, W.Bodega_Nombre, B.Articulo_Id, B.AxB_Existencia AS Existencia, B.AxB_Comprometido AS Comprometido,
+           ISNULL(B.AxB_Existencia, 0) - ISNULL(B.AxB_Comprometido, 0) AS Disponible
+    FROM Articulo_X_Bodega B
+    INNER JOIN Sucursal S ON S.Emp_Id = B.Emp_Id AND S.Suc_Id = B.Suc_Id
+    LEFT JOIN Bodega W ON W.Emp_Id = B.Emp_Id AND W.Suc_Id = B.Suc_Id AND W.Bodega_Id = B.Bodega_Id
+    WHERE B.Emp_Id = @Emp_Id AND B.Articulo_Id = @Articulo_Id
+      AND S.TipoSucursal_Id = (SELECT T.TipoSucursal_Id FROM Sucursal T WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id)
+    ORDER BY S.Suc_Id, B.Bodega_Id
+END
+GO
+-- Inv_Consulta_Movimiento_Inventario: the kardex of articles in a range of branches between two dates: each
+-- stock movement row (document type and number, quantity, net cost) with the balance it leaves.
+CREATE PROCEDURE dbo.Inv_Consulta_Movimiento_Inventario @Emp_Id int, @Suc_Desde int, @Suc_Hasta int, @Fecha_Desde datetime, @Fecha_Hasta datetime,
+    @Articulo_Desde varchar(50), @Articulo_Hasta varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT H.Suc_Id, S.Suc_Nombre, H.Bodega_Id, H.Articulo_Id, A.Articulo_Nombre, H.Cola_Fecha AS Fecha, H.Documento_Tipo, H.Documento_Id,
+           H.Cola_Cantidad AS Cantidad, H.Cola_Costo_Neto AS Costo_Neto,
+           SUM(H.Cola_Cantidad) OVER (PARTITION BY H.Suc_Id, H.Bodega_Id, H.Articulo_Id ORDER BY H.Cola_Fecha ROWS UNBOUNDED PRECEDING) AS Saldo
+    FROM INV_Cola_Existencias_Histo H
+    INNER JOIN Articulo A ON A.Emp_Id = H.Emp_Id AND A.Articulo_Id = H.Articulo_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = H.Emp_Id AND S.Suc_Id = H.Suc_Id
+    WHERE H.Emp_Id = @Emp_Id AND H.Suc_Id BETWEEN @Suc_Desde AND @Suc_Hasta AND H.Articulo_Id BETWEEN @Articulo_Desde AND @Articulo_Hasta
+      AND H.Cola_Fecha >= @Fecha_Desde AND H.Cola_Fecha < DATEADD(day, 1, @Fecha_Hasta)
+    ORDER BY H.Suc_Id, H.Bodega_Id, H.Articulo_Id, H.Cola_Fecha
+END
+GO
+-- P_Consulta_Inv_Cola_Existencias_Lote: the traceability of a lot of an article: its lot stock movements.
+CREATE PROCEDURE dbo.P_Consulta_Inv_Cola_Existencias_Lote @Emp_Id int, @Articulo_Id varchar(50), @Lote_Numero varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT L.Suc_Id, S.Suc_Nombre, L.Bodega_Id, L.Articulo_Id, A.Articulo_Nombre, L.Lote_Numero, L.Articulo_Fecha_Vence, L.Cola_Fecha AS Fecha,
+           L.Documento_Tipo, L.Documento_Id, L.Cola_Cantidad AS Cantidad, L.Prov_Id, L.Cliente_Id
+    FROM INV_Cola_Existencias_lote L
+    INNER JOIN Articulo A ON A.Emp_Id = L.Emp_Id AND A.Articulo_Id = L.Articulo_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = L.Emp_Id AND S.Suc_Id = L.Suc_Id
+    WHERE L.Emp_Id = @Emp_Id AND L.Articulo_Id = @Articulo_Id AND (@Lote_Numero = '' OR L.Lote_Numero = @Lote_Numero)
+    ORDER BY L.Cola_Fecha
+END
+GO
+-- Lista_PedidosPendientes: a distribution centre's applied orders not yet prepared, created between two dates
+-- (for a customer, or all with 0).
+CREATE PROCEDURE dbo.Lista_PedidosPendientes @Emp_Id int, @Cedi_Id int, @Fecha_Desde datetime, @Fecha_Hasta datetime, @Cliente_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT P.Emp_Id, P.Suc_Id, S.Suc_Nombre, P.Pedido_Id, P.CEDI_Id, P.Bodega_Cedi, P.Cliente_Id, P.Pedido_Fecha_Crea, P.Pedido_Fecha_Aplica,
+           P.Pedido_Lineas, P.Pedido_Cantidad, P.Pedido_Costo_Neto, P.Pedido_Observacion
+    FROM Pedido_Encabezado P
+    LEFT JOIN Sucursal S ON S.Emp_Id = P.Emp_Id AND S.Suc_Id = P.Suc_Id
+    WHERE P.Emp_Id = @Emp_Id AND P.CEDI_Id = @Cedi_Id AND P.Pedido_Estado = 'AP'
+      AND P.Pedido_Fecha_Crea >= @Fecha_Desde AND P.Pedido_Fecha_Crea < @Fecha_Hasta
+      AND (@Cliente_Id = 0 OR P.Cliente_Id = @Cliente_Id)
+    ORDER BY P.Pedido_Fecha_Crea, P.Pedido_Id
+END
+GO
+-- Rep_Boleta_Local: a local goods receipt for printing, current or applied: header, supplier and lines.
+CREATE PROCEDURE dbo.Rep_Boleta_Local @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT E.Emp_Id, E.Suc_Id, S.Suc_Nombre, E.Bodega_Id, E.Boleta_Id, E.Orden_Id, E.Prov_Id, P.Prov_Nombre, E.Boleta_Fecha, E.Boleta_Estado,
+           E.Boleta_Subtotal, E.Boleta_Descuento, E.Boleta_Impuesto, E.Boleta_Total, D.Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, D.Detalle_Num_Factura,
+           D.Detalle_Cantidad_Pedida, D.Detalle_Cantidad_Entrada, D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento, D.Detalle_Costo_Neto,
+           D.Detalle_Impuesto, D.Detalle_Total
+    FROM Boleta_Local_Encabezado E
+    INNER JOIN Boleta_Local_Detalle D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Bodega_Id = E.Bodega_Id AND D.Boleta_Id = E.Boleta_Id
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = E.Emp_Id AND P.Prov_Id = E.Prov_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = E.Emp_Id AND S.Suc_Id = E.Suc_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Suc_Id = @Suc_Id AND E.Bodega_Id = @Bodega_Id AND E.Boleta_Id = @Boleta_Id
+    UNION ALL
+    SELECT E.Emp_Id, E.Suc_Id, S.Suc_Nombre, E.Bodega_Id, E.Boleta_Id, E.Orden_Id, E.Prov_Id, P.Prov_Nombre, E.Boleta_Fecha, E.Boleta_Estado,
+           E.Boleta_Subtotal, E.Boleta_Descuento, E.Boleta_Impuesto, E.Boleta_Total, D.Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, D.Detalle_Num_Factura,
+           D.Detalle_Cantidad_Pedida, D.Detalle_Cantidad_Entrada, D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento, D.Detalle_Costo_Neto,
+           D.Detalle_Impuesto, D.Detalle_Total
+    FROM Boleta_Local_Encabezado_Hist E
+    INNER JOIN Boleta_Local_Detalle_Hist D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Bodega_Id = E.Bodega_Id AND D.Boleta_Id = E.Boleta_Id
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = E.Emp_Id AND P.Prov_Id = E.Prov_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = E.Emp_Id AND S.Suc_Id = E.Suc_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Suc_Id = @Suc_Id AND E.Bodega_Id = @Bodega_Id AND E.Boleta_Id = @Boleta_Id
+END
+GO
+-- Rep_Inv_PedidoEspecial_Prov: the articles of customers' special orders created between two dates, by the
+-- suppliers given (the article's suppliers), with the quantity ordered.
+CREATE PROCEDURE dbo.Rep_Inv_PedidoEspecial_Prov @Emp_Id int, @Proveedores varchar(max), @Fecha_Desde datetime, @Fecha_Hasta datetime AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT X.Prov_Id, P.Prov_Nombre, D.Articulo_Id, MAX(D.Articulo_Nombre) AS Articulo_Nombre, SUM(D.Detalle_Cantidad) AS Cantidad, COUNT(DISTINCT E.Pedido_Id) AS Pedidos
+    FROM INV_Pedidos_Esp_Encabezado E
+    INNER JOIN INV_Pedidos_Esp_Detalle D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Pedido_Id = E.Pedido_Id
+    INNER JOIN Articulo_x_Proveedor X ON X.Emp_Id = D.Emp_Id AND X.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = X.Emp_Id AND P.Prov_Id = X.Prov_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Pedido_Fecha_Crea >= @Fecha_Desde AND E.Pedido_Fecha_Crea < DATEADD(day, 1, @Fecha_Hasta)
+      AND ISNULL(E.Pedido_Estado, '') <> 'AN'
+      AND (@Proveedores = '' OR X.Prov_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Proveedores, ',') WHERE value <> ''))
+    GROUP BY X.Prov_Id, P.Prov_Nombre, D.Articulo_Id
+    ORDER BY X.Prov_Id, D.Articulo_Id
+END
+GO
+-- Estadistica_Temporada: an article's sales season: quantity and cost sold in each month of each year.
+CREATE PROCEDURE dbo.Estadistica_Temporada @Emp_Id int, @Articulo_Id varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT DATEPART(year, Fecha_Id) AS Ano, DATEPART(month, Fecha_Id) AS Mes, SUM(Estadistica_Cantidad_Lineas) AS Cantidad, SUM(Estadistica_Costo) AS Costo
+    FROM Estadistica_Vta_Mes_Articulo
+    WHERE Emp_Id = @Emp_Id AND Articulo_Id = @Articulo_Id
+    GROUP BY DATEPART(year, Fecha_Id), DATEPART(month, Fecha_Id)
+    ORDER BY DATEPART(year, Fecha_Id), DATEPART(month, Fecha_Id)
+END
+GO
