@@ -424,3 +424,194 @@ BEGIN
     WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id
 END
 GO
+-- Com_Sugerido_Aplicar: applies a calculated suggestion (TSugerido.Aplicar): its lines to buy become
+-- documents saved (GU) for the user to apply: with supplier type 1 an order of each branch to the
+-- distribution centre; otherwise, per branch and supplier, a local purchase order, or a foreign one (with
+-- the customs, transport, incoterm and delivery date given) for a foreign supplier. With @Negociacion 1
+-- (from Com_Sugerido_Aplicar_Negociacion) the suppliers that distribute through the centre are left out and
+-- the orders take the negotiated terms. Each document is kept in Sugerido_Pedido_Orden_Detalle; the
+-- suggestion is marked AP by the user.
+CREATE PROCEDURE dbo.Com_Sugerido_Aplicar @Emp_Id int, @Sugerido_Id int, @Tipo_Prov int, @Cedi_Id int, @Usuario_Id int, @Aduana_Id int,
+    @Transporte_Id int, @Incoterm_Id int, @Fecha_Entrega datetime, @Negociacion bit = 0 AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Ahora datetime
+    SET @Ahora = GETDATE()
+    IF EXISTS (SELECT 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido_Estado IN ('AP', 'AN'))
+        RETURN;
+    IF @Tipo_Prov = 1
+    BEGIN
+        INSERT INTO Pedido_Encabezado (Emp_Id, Suc_Id, Pedido_Id, CEDI_Id, Bodega_Cedi, Pedido_Tipo, Pedido_Costo_Bruto, Pedido_Descuento, Pedido_Impuesto,
+            Pedido_Costo_Neto, Pedido_Estado, Pedido_Usuario_Crea, Pedido_Fecha_Crea, Pedido_Lineas, Pedido_Cantidad, Pedido_Sugerido, Pedido_Observacion)
+        SELECT @Emp_Id, G.Suc_ID,
+            ISNULL((SELECT MAX(X.Pedido_Id) FROM (SELECT P.Pedido_Id FROM Pedido_Encabezado P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = G.Suc_ID
+                    UNION ALL SELECT H.Pedido_Id FROM Pedido_Encabezado_Historico H WHERE H.Emp_Id = @Emp_Id AND H.Suc_Id = G.Suc_ID) X), 0) + 1,
+            @Cedi_Id, (SELECT MIN(B.Bodega_Id) FROM Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Cedi_Id), 1, G.Costo, 0, 0, G.Costo, 'GU', @Usuario_Id, @Ahora,
+            G.Lineas, G.Cantidad, 1, 'Sugerido ' + CAST(@Sugerido_Id AS varchar(20))
+        FROM (SELECT Suc_ID, SUM(Cantidad * ISNULL(Costo, 0)) AS Costo, COUNT(*) AS Lineas, SUM(Cantidad) AS Cantidad FROM Sugerido_Detalle
+              WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Cantidad > 0 GROUP BY Suc_ID) G
+        INSERT INTO Pedido_Detalle (Emp_Id, Suc_Id, Pedido_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Estado, Detalle_Fecha, Detalle_Sugerido,
+            Detalle_Costo_Bruto, Detalle_Descuento, Detalle_Impuesto, Detalle_Costo_Neto, Detalle_Existencia, Detalle_Existencia_Cedi, Detalle_PromedioVentaDiaria,
+            Detalle_Minimo_Existencia, Detalle_Maximo_Existencia, Detalle_Cant_Transito, Detalle_Comprometido, Detalle_Pedido_Esp, Detalle_Demanda, Cedi_Id)
+        SELECT @Emp_Id, S.Suc_ID, P.Pedido_Id, ROW_NUMBER() OVER (PARTITION BY S.Suc_ID ORDER BY S.Linea_ID), S.Articulo_ID, S.Cantidad, 'GU', @Ahora, S.Sugerido,
+            S.Costo, 0, 0, S.Costo, S.Existencia, S.Existencia_CEDI, S.PromedioVentaDiaria, S.Minimo_Existencia, S.Maximo_Existencia, S.Transito, S.Comprometido,
+            S.Detalle_Pedido_Esp, S.Detalle_Demanda, @Cedi_Id
+        FROM Sugerido_Detalle S
+        INNER JOIN Pedido_Encabezado P ON P.Emp_Id = @Emp_Id AND P.Suc_Id = S.Suc_ID AND P.Pedido_Fecha_Crea = @Ahora AND P.Pedido_Usuario_Crea = @Usuario_Id AND P.Pedido_Sugerido = 1
+        WHERE S.Emp_ID = @Emp_Id AND S.Sugerido_ID = @Sugerido_Id AND S.Cantidad > 0
+        INSERT INTO Sugerido_Pedido_Orden_Detalle (Emp_Id, Sugerido_Id, Suc_Id, Documento_ID, Tipo_Doc)
+        SELECT @Emp_Id, @Sugerido_Id, Suc_Id, Pedido_Id, 'PED' FROM Pedido_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Pedido_Fecha_Crea = @Ahora AND Pedido_Usuario_Crea = @Usuario_Id AND Pedido_Sugerido = 1
+    END
+    ELSE
+    BEGIN
+        INSERT INTO Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Agencia_Id, Orden_Descuento_Global, Orden_Observacion, Orden_Costo_Bruto,
+            Orden_Descuento, Orden_ProntoPago, Orden_Impuesto, Orden_Gasto, Orden_Bonificacion_Monto, Orden_Costo_Neto, Orden_Estado, Orden_Consignacion,
+            Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Tipo_Transito, Prov_distribuye, Orden_Fecha_Entrada_Estimada, Orden_Descuento_Financiero,
+            Orden_Dias_Descuento_Financiero, Orden_Contador)
+        SELECT @Emp_Id, G.Suc_ID,
+            ISNULL((SELECT MAX(O.Orden_Id) FROM Orden_Local_Encabezado O WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = G.Suc_ID), 0)
+                + ROW_NUMBER() OVER (PARTITION BY G.Suc_ID ORDER BY G.Proveedor_ID),
+            (SELECT MIN(B.Bodega_Id) FROM Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = G.Suc_ID), G.Proveedor_ID,
+            (SELECT MIN(A.Agencia_Id) FROM Proveedor_Agencia A WHERE A.Emp_Id = @Emp_Id AND A.Prov_Id = G.Proveedor_ID), 0,
+            'Sugerido ' + CAST(@Sugerido_Id AS varchar(20)), G.Bruto, G.Descuento, 0, 0, 0, 0, G.Bruto - G.Descuento, 'GU',
+            ISNULL((SELECT E.Sugerido_Consignacion FROM Sugerido_Encabezado E WHERE E.Emp_ID = @Emp_Id AND E.Sugerido_ID = @Sugerido_Id), 0),
+            @Ahora, @Usuario_Id, 'N', 0, ISNULL(N.Sugerido_Fecha_Entrada_Estimada, @Fecha_Entrega), ISNULL(N.Sugerido_Descuento_Financiero, 0),
+            ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0
+        FROM (SELECT D.Suc_ID, D.Proveedor_ID, SUM(D.Cantidad * ISNULL(D.Costo, 0)) AS Bruto, SUM(D.Cantidad * ISNULL(D.Costo, 0) * ISNULL(D.Descuento, 0) / 100) AS Descuento
+              FROM Sugerido_Detalle D LEFT JOIN Proveedor V ON V.Emp_Id = D.Emp_ID AND V.Prov_Id = D.Proveedor_ID
+              WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Cantidad > 0 AND ISNULL(V.Prov_Extranjero, 0) = 0
+              GROUP BY D.Suc_ID, D.Proveedor_ID) G
+        LEFT JOIN Sugerido_Negociacion_Proveedor N ON N.Emp_ID = @Emp_Id AND N.Sugerido_ID = @Sugerido_Id AND N.Prov_ID = G.Proveedor_ID AND @Negociacion = 1
+        WHERE @Negociacion = 0 OR ISNULL(N.Prov_distribuye, 0) = 0
+        INSERT INTO Orden_Local_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Transito, Detalle_Fecha, Detalle_Bulto, Detalle_Factor_Empaque,
+            Detalle_Cantidad, Detalle_Cancelado, Detalle_Recibido, Detalle_Sugerido, Detalle_Demanda, Detalle_Pedido_Esp, Detalle_Bonifica, Detalle_Factor_Unitario,
+            Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_Gasto,
+            Detalle_Bonificacion_Monto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Total, Detalle_Estado, Detalle_Existencia, Detalle_Cantidad_Transito)
+        SELECT @Emp_Id, S.Suc_ID, O.Orden_Id, ROW_NUMBER() OVER (PARTITION BY S.Suc_ID, S.Proveedor_ID ORDER BY S.Linea_ID), S.Articulo_ID, 1, @Ahora, 0, S.Factor_Empaque,
+            S.Cantidad, 0, 0, S.Sugerido, S.Detalle_Demanda, S.Detalle_Pedido_Esp, ISNULL(S.Bonificado, 0), 1,
+            S.Costo, ISNULL(S.Descuento, 0), S.Costo * ISNULL(S.Descuento, 0) / 100, S.Costo * (1 - ISNULL(S.Descuento, 0) / 100), 0, 0, 0,
+            ISNULL(S.Bonificacion_Monto, 0), S.Cantidad * S.Costo, S.Cantidad * S.Costo * (1 - ISNULL(S.Descuento, 0) / 100),
+            S.Cantidad * S.Costo * (1 - ISNULL(S.Descuento, 0) / 100), 'GU', S.Existencia, 0
+        FROM Sugerido_Detalle S
+        INNER JOIN Orden_Local_Encabezado O ON O.Emp_Id = @Emp_Id AND O.Suc_Id = S.Suc_ID AND O.Prov_Id = S.Proveedor_ID AND O.Orden_Fecha_Crea = @Ahora
+            AND O.Orden_Usuario_Crea = @Usuario_Id AND O.Orden_Estado = 'GU'
+        WHERE S.Emp_ID = @Emp_Id AND S.Sugerido_ID = @Sugerido_Id AND S.Cantidad > 0
+        INSERT INTO Sugerido_Pedido_Orden_Detalle (Emp_Id, Sugerido_Id, Suc_Id, Documento_ID, Tipo_Doc)
+        SELECT @Emp_Id, @Sugerido_Id, Suc_Id, Orden_Id, 'LOC' FROM Orden_Local_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Orden_Fecha_Crea = @Ahora AND Orden_Usuario_Crea = @Usuario_Id AND Orden_Estado = 'GU' AND Prov_distribuye = 0
+        INSERT INTO Orden_Exterior_Encabezado (Emp_Id, Suc_Id, Orden_Id, Aduana_Id, Bodega_Id, Incoterm_Id, Moneda_Id, Pais_Id, Prov_Id, Transporte_Id,
+            Orden_Fecha_Entrega, Orden_Tipo_Transito, Orden_Comentario, Orden_Costo_Bruto, Orden_Costo_Neto, Orden_Descuento, Orden_ProntoPago,
+            Orden_Descuento_Global, Orden_Impuesto, Orden_Estado, Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Consignacion)
+        SELECT @Emp_Id, G.Suc_ID,
+            ISNULL((SELECT MAX(O.Orden_Id) FROM Orden_Exterior_Encabezado O WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = G.Suc_ID), 0)
+                + ROW_NUMBER() OVER (PARTITION BY G.Suc_ID ORDER BY G.Proveedor_ID),
+            @Aduana_Id, (SELECT MIN(B.Bodega_Id) FROM Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = G.Suc_ID), @Incoterm_Id, V.Moneda_Id, V.Pais_Id,
+            G.Proveedor_ID, @Transporte_Id, @Fecha_Entrega, 'N', 'Sugerido ' + CAST(@Sugerido_Id AS varchar(20)), G.Bruto, G.Bruto - G.Descuento, G.Descuento,
+            0, 0, 0, 'GU', @Ahora, @Usuario_Id, 0
+        FROM (SELECT D.Suc_ID, D.Proveedor_ID, SUM(D.Cantidad * ISNULL(D.Costo, 0)) AS Bruto, SUM(D.Cantidad * ISNULL(D.Costo, 0) * ISNULL(D.Descuento, 0) / 100) AS Descuento
+              FROM Sugerido_Detalle D INNER JOIN Proveedor P ON P.Emp_Id = D.Emp_ID AND P.Prov_Id = D.Proveedor_ID
+              WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Cantidad > 0 AND P.Prov_Extranjero = 1
+              GROUP BY D.Suc_ID, D.Proveedor_ID) G
+        INNER JOIN Proveedor V ON V.Emp_Id = @Emp_Id AND V.Prov_Id = G.Proveedor_ID
+        INSERT INTO Orden_Exterior_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Transito, Detalle_Fecha, Detalle_Bulto, Detalle_Factor_Empaque,
+            Detalle_Cantidad, Detalle_Cancelado, Detalle_Recibido, Detalle_Sugerido, Detalle_Demanda, Detalle_Bonifica, Detalle_Factor_Unitario, Detalle_Costo_Bruto,
+            Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto,
+            Detalle_Total, Detalle_Estado, Detalle_Cantidad_Fiscal, Detalle_Pedido_Esp)
+        SELECT @Emp_Id, S.Suc_ID, O.Orden_Id, ROW_NUMBER() OVER (PARTITION BY S.Suc_ID, S.Proveedor_ID ORDER BY S.Linea_ID), S.Articulo_ID, 1, @Ahora, 0, S.Factor_Empaque,
+            S.Cantidad, 0, 0, S.Sugerido, S.Detalle_Demanda, ISNULL(S.Bonificado, 0), 1, S.Costo, ISNULL(S.Descuento, 0), S.Costo * ISNULL(S.Descuento, 0) / 100,
+            S.Costo * (1 - ISNULL(S.Descuento, 0) / 100), 0, 0, S.Cantidad * S.Costo, S.Cantidad * S.Costo * (1 - ISNULL(S.Descuento, 0) / 100),
+            S.Cantidad * S.Costo * (1 - ISNULL(S.Descuento, 0) / 100), 'GU', 0, S.Detalle_Pedido_Esp
+        FROM Sugerido_Detalle S
+        INNER JOIN Orden_Exterior_Encabezado O ON O.Emp_Id = @Emp_Id AND O.Suc_Id = S.Suc_ID AND O.Prov_Id = S.Proveedor_ID AND O.Orden_Fecha_Crea = @Ahora
+            AND O.Orden_Usuario_Crea = @Usuario_Id AND O.Orden_Estado = 'GU'
+        WHERE S.Emp_ID = @Emp_Id AND S.Sugerido_ID = @Sugerido_Id AND S.Cantidad > 0
+        INSERT INTO Sugerido_Pedido_Orden_Detalle (Emp_Id, Sugerido_Id, Suc_Id, Documento_ID, Tipo_Doc)
+        SELECT @Emp_Id, @Sugerido_Id, Suc_Id, Orden_Id, 'EXT' FROM Orden_Exterior_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Orden_Fecha_Crea = @Ahora AND Orden_Usuario_Crea = @Usuario_Id AND Orden_Estado = 'GU'
+    END
+    UPDATE Sugerido_Encabezado SET Sugerido_Estado = 'AP', Sugerido_Usuario_Aplica = @Usuario_Id, Sugerido_Fecha_Aplica = @Ahora
+    WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id
+END
+GO
+-- Com_Sugerido_Aplicar_Negociacion: applies a suggestion with the terms negotiated with its suppliers
+-- (TSugerido.AplicarConNegociacion, after saving them in Sugerido_Negociacion_Proveedor): a supplier that
+-- distributes through a distribution centre gets one local order at that centre for all the branches'
+-- quantities (to be distributed, watched per branch in Sugerido_Monitor_Distribucion as DI); the other
+-- suppliers get their orders as Com_Sugerido_Aplicar makes them, with the negotiated terms.
+CREATE PROCEDURE dbo.Com_Sugerido_Aplicar_Negociacion @Emp_Id int, @Sugerido_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Ahora datetime
+    SET @Ahora = GETDATE()
+    IF EXISTS (SELECT 1 FROM Sugerido_Encabezado WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Sugerido_Estado IN ('AP', 'AN'))
+        RETURN;
+    INSERT INTO Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Agencia_Id, Orden_Descuento_Global, Orden_Observacion, Orden_Costo_Bruto,
+        Orden_Descuento, Orden_ProntoPago, Orden_Impuesto, Orden_Gasto, Orden_Bonificacion_Monto, Orden_Costo_Neto, Orden_Estado, Orden_Consignacion,
+        Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Tipo_Transito, Prov_distribuye, Orden_Fecha_Entrada_Estimada, Orden_Descuento_Financiero,
+        Orden_Dias_Descuento_Financiero, Orden_Contador)
+    SELECT @Emp_Id, N.Sugerido_Cedi,
+        ISNULL((SELECT MAX(O.Orden_Id) FROM Orden_Local_Encabezado O WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = N.Sugerido_Cedi), 0)
+            + ROW_NUMBER() OVER (PARTITION BY N.Sugerido_Cedi ORDER BY N.Prov_ID),
+        (SELECT MIN(B.Bodega_Id) FROM Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = N.Sugerido_Cedi), N.Prov_ID,
+        (SELECT MIN(A.Agencia_Id) FROM Proveedor_Agencia A WHERE A.Emp_Id = @Emp_Id AND A.Prov_Id = N.Prov_ID), 0, 'Sugerido ' + CAST(@Sugerido_Id AS varchar(20)),
+        (SELECT SUM(D.Cantidad * ISNULL(D.Costo, 0)) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0),
+        0, 0, 0, 0, 0,
+        (SELECT SUM(D.Cantidad * ISNULL(D.Costo, 0) * (1 - ISNULL(D.Descuento, 0) / 100)) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0),
+        'GU', 0, @Ahora, @Usuario_Id, 'N', 1, N.Sugerido_Fecha_Entrada_Estimada, ISNULL(N.Sugerido_Descuento_Financiero, 0), ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0
+    FROM Sugerido_Negociacion_Proveedor N
+    WHERE N.Emp_ID = @Emp_Id AND N.Sugerido_ID = @Sugerido_Id AND N.Prov_distribuye = 1
+      AND EXISTS (SELECT 1 FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0)
+    INSERT INTO Orden_Local_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Transito, Detalle_Fecha, Detalle_Bulto, Detalle_Factor_Empaque,
+        Detalle_Cantidad, Detalle_Cancelado, Detalle_Recibido, Detalle_Sugerido, Detalle_Bonifica, Detalle_Factor_Unitario, Detalle_Costo_Bruto, Detalle_Porc_Descuento,
+        Detalle_Descuento, Detalle_Costo_Neto, Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_Gasto, Detalle_Bonificacion_Monto, Detalle_SubTotal_Bruto,
+        Detalle_SubTotal_Neto, Detalle_Total, Detalle_Estado, Detalle_Cantidad_Transito)
+    SELECT @Emp_Id, O.Suc_Id, O.Orden_Id, ROW_NUMBER() OVER (PARTITION BY O.Orden_Id ORDER BY G.Articulo_ID), G.Articulo_ID, 1, @Ahora, 0, G.Factor_Empaque,
+        G.Cantidad, 0, 0, G.Sugerido, G.Bonificado, 1, G.Costo, G.Descuento, G.Costo * G.Descuento / 100, G.Costo * (1 - G.Descuento / 100), 0, 0, 0, 0,
+        G.Cantidad * G.Costo, G.Cantidad * G.Costo * (1 - G.Descuento / 100), G.Cantidad * G.Costo * (1 - G.Descuento / 100), 'GU', 0
+    FROM (SELECT Proveedor_ID, Articulo_ID, SUM(Cantidad) AS Cantidad, SUM(Sugerido) AS Sugerido, SUM(ISNULL(Bonificado, 0)) AS Bonificado, MAX(ISNULL(Costo, 0)) AS Costo,
+                 MAX(ISNULL(Descuento, 0)) AS Descuento, MAX(Factor_Empaque) AS Factor_Empaque
+          FROM Sugerido_Detalle WHERE Emp_ID = @Emp_Id AND Sugerido_ID = @Sugerido_Id AND Cantidad > 0 GROUP BY Proveedor_ID, Articulo_ID) G
+    INNER JOIN Orden_Local_Encabezado O ON O.Emp_Id = @Emp_Id AND O.Prov_Id = G.Proveedor_ID AND O.Orden_Fecha_Crea = @Ahora AND O.Orden_Usuario_Crea = @Usuario_Id
+        AND O.Prov_distribuye = 1
+    INSERT INTO Sugerido_Monitor_Distribucion (Emp_Id, CEDI_Id, Bodega_Id, Orden_Id, Suc_Id, Sugerido_Id, Estado)
+    SELECT DISTINCT @Emp_Id, O.Suc_Id, O.Bodega_Id, O.Orden_Id, D.Suc_ID, @Sugerido_Id, 'DI'
+    FROM Orden_Local_Encabezado O
+    INNER JOIN Sugerido_Detalle D ON D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = O.Prov_Id AND D.Cantidad > 0
+    WHERE O.Emp_Id = @Emp_Id AND O.Orden_Fecha_Crea = @Ahora AND O.Orden_Usuario_Crea = @Usuario_Id AND O.Prov_distribuye = 1
+    INSERT INTO Sugerido_Pedido_Orden_Detalle (Emp_Id, Sugerido_Id, Suc_Id, Documento_ID, Tipo_Doc)
+    SELECT @Emp_Id, @Sugerido_Id, Suc_Id, Orden_Id, 'LOC' FROM Orden_Local_Encabezado
+    WHERE Emp_Id = @Emp_Id AND Orden_Fecha_Crea = @Ahora AND Orden_Usuario_Crea = @Usuario_Id AND Prov_distribuye = 1
+    EXEC dbo.Com_Sugerido_Aplicar @Emp_Id, @Sugerido_Id, 2, 0, @Usuario_Id, 0, 0, 0, @Ahora, 1
+END
+GO
+-- Com_Sugerido_Aplicar_Distribucion: applies the receipt, at the distribution centre, of an order a supplier
+-- distributes (pending distribution, PD): its goods enter the centre's warehouse as a receipt does and the
+-- branches watched for it become received (RE).
+CREATE PROCEDURE dbo.Com_Sugerido_Aplicar_Distribucion @Emp_Id int, @Cedi_Id int, @Bodega_Id int, @Boleta_Id int, @Usuario_Id int, @Valor int = 0 AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Orden_Id bigint
+    DECLARE @Prov_Id int
+    DECLARE @Agencia_Id int
+    SELECT @Orden_Id = Orden_Id, @Prov_Id = Prov_Id, @Agencia_Id = Agencia_Id FROM Boleta_Local_Encabezado
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Boleta_Estado = 'PD'
+    IF @Orden_Id IS NULL
+        RETURN;
+    UPDATE Boleta_Local_Encabezado SET Boleta_Estado = 'GU' WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    EXEC dbo.Inv_Boleta_Local_Aplicar @Emp_Id, @Cedi_Id, @Bodega_Id, @Boleta_Id, @Orden_Id, @Prov_Id, @Agencia_Id, @Usuario_Id, 0
+    UPDATE Sugerido_Monitor_Distribucion SET Estado = 'RE', Boleta_Id = @Boleta_Id, Fecha_Recepcion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Orden_Id = @Orden_Id AND Estado = 'DI'
+END
+GO
+-- Com_Sugerido_Anular_Distribucion: takes back the pending distribution of a receipt at the distribution
+-- centre: the receipt returns to saved (GU) and the branches watched for it are released.
+CREATE PROCEDURE dbo.Com_Sugerido_Anular_Distribucion @Emp_Id int, @Cedi_Id int, @Bodega_Id int, @Boleta_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Sugerido_Monitor_Distribucion SET Boleta_Id = NULL, Fecha_Recepcion = NULL
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Estado = 'DI'
+    UPDATE Boleta_Local_Encabezado SET Boleta_Estado = 'GU', Boleta_Fecha_Aplica = NULL, Boleta_Usuario_Aplica = NULL
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Boleta_Estado = 'PD'
+END
+GO

@@ -23,30 +23,35 @@ Public Class ComprasSugeridoTests
         End Using
     End Function
 
-    ' Branch 1 holds 3 of an article whose maximum is 20 units, bought from supplier 7 in packs of 6 at 5:
-    ' the suggestion generated for supplier 7 and branch 1 has its line, and calculating it suggests the
-    ' 17 missing rounded up to 3 packs, 18, and leaves the suggestion calculated with its total.
-    <Fact>
-    Public Sub Sugerido_GeneradoYCalculado_SugiereLoQueFaltaEnPaquetes()
-        Dim vArticulo = "SG" & Guid.NewGuid().ToString("N").Substring(0, 10)
+    ' Branch 1 holds 3 of an article of its own whose maximum is 20 units, bought from supplier 7 in packs of 6
+    ' at 5; a suggestion for supplier 7 and branch 1 is generated; gives its number and the article.
+    Private Shared Function Sugerido_Generado(pLlave As String, ByRef pArticulo As String) As Integer
+        pArticulo = "SG" & Guid.NewGuid().ToString("N").Substring(0, 10)
         Escalar("Insert Into Articulo (Emp_Id, Articulo_Id, Articulo_Codigo_Principal, Articulo_Nombre, Articulo_Activo, Articulo_Rotacion_Dias, " &
-                "Articulo_Rotacion_Minimo, Articulo_Rotacion_Maximo, Articulo_ABC) Values (@p0, @p1, @p1, 'Tornillo', 1, 0, 5, 20, 'A')", Emp, vArticulo)
-        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual, AxS_Precio1, AxS_Activo, AxS_Activo_Venta) Values (@p0, 1, @p1, 4, 9, 1, 1)", Emp, vArticulo)
-        Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 3, 0)", Emp, vArticulo)
-        Escalar("Insert Into Articulo_x_Proveedor (Emp_Id, Articulo_Id, Prov_Id, Prov_Principal, Prov_costo, Prov_Factor_Empaque) Values (@p0, @p1, 7, 1, 5, 6)", Emp, vArticulo)
-
-        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
-        Dim vServicio As New WCFCompras()
-        Dim vRespuesta = vServicio.Sugerido_Insert(vLlave, New TRegSugeridoEncabezado With {
+                "Articulo_Rotacion_Minimo, Articulo_Rotacion_Maximo, Articulo_ABC) Values (@p0, @p1, @p1, 'Tornillo', 1, 0, 5, 20, 'A')", Emp, pArticulo)
+        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual, AxS_Precio1, AxS_Activo, AxS_Activo_Venta) Values (@p0, 1, @p1, 4, 9, 1, 1)", Emp, pArticulo)
+        Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 3, 0)", Emp, pArticulo)
+        Escalar("Insert Into Articulo_x_Proveedor (Emp_Id, Articulo_Id, Prov_Id, Prov_Principal, Prov_costo, Prov_Factor_Empaque) Values (@p0, @p1, 7, 1, 5, 6)", Emp, pArticulo)
+        Dim vRespuesta = New WCFCompras().Sugerido_Insert(pLlave, New TRegSugeridoEncabezado With {
             .Emp_ID = Emp, .Centro_Compras = 1, .Usuario_Crea = 1,
             .Parametros = "<?xml version=""1.0""?><Sugerido><Empresa Id=""2261""/><CentroCompra Id=""1""/><Sucursales><Sucursal Id=""1""/></Sucursales>" &
                           "<TipoProveedor Id=""2""><Proveedor Id=""7""/></TipoProveedor></Sugerido>"})
         Assert.StartsWith("ID:", vRespuesta)
-        Dim vSugeridoId = CInt(vRespuesta.Substring(3))
+        Return CInt(vRespuesta.Substring(3))
+    End Function
+
+    ' The generated suggestion has the article's line with the branch's stock and supplier; calculating it
+    ' suggests the 17 missing rounded up to 3 packs, 18, and leaves the suggestion calculated with its total.
+    <Fact>
+    Public Sub Sugerido_GeneradoYCalculado_SugiereLoQueFaltaEnPaquetes()
+        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim vArticulo As String = Nothing
+        Dim vSugeridoId = Sugerido_Generado(vLlave, vArticulo)
         Dim vLinea = "From Sugerido_Detalle Where Emp_ID = @p0 And Sugerido_ID = @p1 And Articulo_ID = @p2"
         Assert.Equal(3.0, CDbl(Escalar("Select Existencia " & vLinea, Emp, vSugeridoId, vArticulo)))
         Assert.Equal(7, CInt(Escalar("Select Proveedor_ID " & vLinea, Emp, vSugeridoId, vArticulo)))
 
+        Dim vServicio As New WCFCompras()
         Dim vSugerido = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
         vSugerido.Usuario_Aplica = 1
         Assert.Equal("", vServicio.Sugerido_Calcular(vLlave, vSugerido))
@@ -54,5 +59,24 @@ Public Class ComprasSugeridoTests
         Dim vEncabezado = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
         Assert.Equal("CA", vEncabezado.Estado)
         Assert.True(vEncabezado.Total >= 18 * 5)
+    End Sub
+
+    ' Applying a calculated suggestion leaves, for the local supplier, a saved purchase order of the branch
+    ' with the article's quantity, recorded as the suggestion's document; the suggestion is applied.
+    <Fact>
+    Public Sub Sugerido_Aplicado_CreaLaOrdenLocalDelProveedor()
+        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim vArticulo As String = Nothing
+        Dim vSugeridoId = Sugerido_Generado(vLlave, vArticulo)
+        Dim vServicio As New WCFCompras()
+        Dim vSugerido = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
+        vSugerido.Usuario_Aplica = 1
+        Assert.Equal("", vServicio.Sugerido_Calcular(vLlave, vSugerido))
+        Assert.Equal("", vServicio.Sugerido_Aplicar(vLlave, vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId), 0, 0, 0, New Date(2031, 1, 1), 0))
+
+        Dim vOrden = CLng(Escalar("Select Documento_ID From Sugerido_Pedido_Orden_Detalle Where Emp_Id = @p0 And Sugerido_Id = @p1 And Tipo_Doc = 'LOC'", Emp, vSugeridoId))
+        Assert.Equal(18.0, CDbl(Escalar("Select Detalle_Cantidad From Orden_Local_Detalle Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1 And Articulo_Id = @p2", Emp, vOrden, vArticulo)))
+        Assert.Equal(7, CInt(Escalar("Select Prov_Id From Orden_Local_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1", Emp, vOrden)))
+        Assert.Equal("AP", vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId).Estado)
     End Sub
 End Class
