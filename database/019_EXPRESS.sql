@@ -360,3 +360,101 @@ CREATE TABLE Pais_Servicio (
     Pais_Longitud_Default decimal(18,8) NULL
 )
 GO
+
+-- TExpAnalisisTiemposPorOrdenPAR.Exp_Analiza_Tiempo_Ordenes_Par: the time analysis of one order, one
+-- row per stage (O order taken, D dispatch, F invoice, R route, T delivered) with when it entered and
+-- left the stage, how long it took, the stage's estimate (Exp_Tiempo) and the difference, plus the
+-- order's totals row (Estatus 'Totales') the monitor reads. Times and spans are datetimes counted
+-- from 1900-01-01, as the readers take them; a stage not reached yet counts until now.
+CREATE PROCEDURE dbo.Exp_Analiza_Tiempo_Ordenes_Par @Emp_Id int, @CC_Id int, @Orden_Id int
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Base datetime
+    DECLARE @Ahora datetime
+    DECLARE @Suc_Id int
+    DECLARE @Suc_Nombre varchar(100)
+    DECLARE @Orden datetime
+    DECLARE @Registro datetime
+    DECLARE @Despacho datetime
+    DECLARE @Factura datetime
+    DECLARE @Ruta datetime
+    DECLARE @Terminada datetime
+    SET @Base = '19000101'
+    SET @Ahora = GETDATE()
+    SELECT @Suc_Id = A.Orden_Suc_Factura, @Orden = ISNULL(A.Orden_Inicio_Registro, A.Orden_Fec_Activar),
+           @Registro = ISNULL(A.Orden_Fin_Registro, A.Orden_Fec_Activar), @Despacho = A.Orden_Fec_Despacho,
+           @Factura = A.Orden_Fec_Factura, @Ruta = A.Orden_Fec_Ruta, @Terminada = A.Orden_Fec_Terminada
+    FROM Exp_Orden_Encabezado_Par A
+    WHERE A.Emp_Id = @Emp_Id AND A.CC_Id = @CC_Id AND A.Orden_Id = @Orden_Id
+    IF @Orden IS NULL
+        RETURN;
+    SELECT @Suc_Nombre = Suc_Nombre FROM Sucursal WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+    IF @Suc_Nombre IS NULL
+        SET @Suc_Nombre = ''
+    DELETE FROM Exp_Analisis_Tiempos_Por_Orden_PAR WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    DELETE FROM Exp_Analisis_Tiempos_PAR WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'O', 1, @Suc_Nombre, @Orden, ISNULL(@Registro, @Ahora)
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'D', 2, @Suc_Nombre, @Registro, ISNULL(@Despacho, @Ahora)
+    WHERE @Registro IS NOT NULL
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'F', 3, @Suc_Nombre, @Despacho, ISNULL(@Factura, @Ahora)
+    WHERE @Despacho IS NOT NULL
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'R', 4, @Suc_Nombre, @Factura, ISNULL(@Ruta, @Ahora)
+    WHERE @Factura IS NOT NULL
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'T', 5, @Suc_Nombre, @Ruta, ISNULL(@Terminada, @Ahora)
+    WHERE @Ruta IS NOT NULL
+    UPDATE Exp_Analisis_Tiempos_Por_Orden_PAR
+    SET Duro = DATEADD(second, DATEDIFF(second, Entro, Salio), @Base),
+        Orden = ISNULL(@Orden, @Base), Despacho = ISNULL(@Despacho, @Base), Factura = ISNULL(@Factura, @Base),
+        Ruta = ISNULL(@Ruta, @Base), Terminada = ISNULL(@Terminada, @Base),
+        Duro_Orden = DATEADD(second, DATEDIFF(second, @Orden, ISNULL(@Registro, @Ahora)), @Base),
+        Duro_Despacho = DATEADD(second, DATEDIFF(second, ISNULL(@Registro, @Ahora), ISNULL(@Despacho, @Ahora)), @Base),
+        Duro_Factura = DATEADD(second, DATEDIFF(second, ISNULL(@Despacho, @Ahora), ISNULL(@Factura, @Ahora)), @Base),
+        Duro_Ruta = DATEADD(second, DATEDIFF(second, ISNULL(@Factura, @Ahora), ISNULL(@Ruta, @Ahora)), @Base),
+        Estimado = ISNULL((SELECT T.Tiempo_Maximo FROM Exp_Tiempo T WHERE T.Emp_id = @Emp_Id AND T.Estatus_Id = Exp_Analisis_Tiempos_Por_Orden_PAR.Estatus), @Base),
+        Estimado_Cambio = ISNULL((SELECT T.Tiempo_Cambio FROM Exp_Tiempo T WHERE T.Emp_id = @Emp_Id AND T.Estatus_Id = Exp_Analisis_Tiempos_Por_Orden_PAR.Estatus), @Base)
+    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    UPDATE Exp_Analisis_Tiempos_Por_Orden_PAR
+    SET Diferencia = DATEADD(second, DATEDIFF(second, Estimado, Duro), @Base),
+        Retraso = CASE WHEN Estimado > @Base AND Duro > Estimado THEN 'SI' ELSE 'NO' END,
+        Estado = CASE WHEN Estimado > @Base AND Duro > Estimado THEN 'Atrasada'
+                      WHEN Estimado_Cambio > @Base AND Duro > Estimado_Cambio THEN 'Alerta' ELSE 'A tiempo' END
+    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    INSERT INTO Exp_Analisis_Tiempos_PAR (Emp_Id, CC_id, Orden_Id, Suc_Id, Estatus, Ruta, Terminada, Duro, Estimado, Estimado_Cambio,
+        Estado, Duro_Orden, Duro_Despacho, Duro_Factura, Duro_Ruta)
+    SELECT @Emp_Id, @CC_Id, @Orden_Id, ISNULL(@Suc_Id, 0), 'Totales', ISNULL(@Ruta, @Base), ISNULL(@Terminada, @Base),
+           DATEADD(second, DATEDIFF(second, @Orden, ISNULL(@Terminada, @Ahora)), @Base),
+           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado)), @Base),
+           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado_Cambio)), @Base),
+           CASE WHEN @Terminada IS NULL THEN 'En proceso' ELSE 'Terminada' END,
+           MAX(Duro_Orden), MAX(Duro_Despacho), MAX(Duro_Factura), MAX(Duro_Ruta)
+    FROM Exp_Analisis_Tiempos_Por_Orden_PAR
+    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+END
+GO
+
+-- TExpOrden (e-commerce order): the lines of the order (Exp_Detalle_Pedido_Eco) with the store of the
+-- delivery zone that supplies each one: the billing store when it has the quantity free, else the
+-- zone's stores in their zone order; 0 when none has it.
+CREATE PROCEDURE dbo.Exp_Distribucion_Pedido_Sucursales @Emp_Id int, @Suc_Id int, @NumeroOrden bigint, @CC_Id int, @Zona_Id int,
+    @Cadena_Id int, @Suc_Factura int
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT CAST(ISNULL((SELECT TOP 1 Z.Suc_id FROM Exp_Sucursal_x_Zona Z
+               LEFT JOIN Sucursal S ON S.Emp_Id = Z.Emp_Id AND S.Suc_Id = Z.Suc_id
+               WHERE Z.Emp_Id = @Emp_Id AND Z.CC_id = @CC_Id AND Z.Zona_id = @Zona_Id
+                 AND (SELECT ISNULL(SUM(ISNULL(B.AxB_Existencia, 0) - ISNULL(B.AxB_Comprometido, 0)), 0) FROM Articulo_x_Bodega B
+                      WHERE B.Emp_Id = Z.Emp_Id AND B.Suc_Id = Z.Suc_id AND B.Articulo_Id = D.Articulo_Id) >= D.Detalle_Pedido
+               ORDER BY CASE WHEN Z.Suc_id = @Suc_Factura THEN 0 WHEN S.Cadena_Id = @Cadena_Id THEN 1 ELSE 2 END,
+                        Z.Suc_Zona_Orden, Z.Suc_id), 0) AS smallint) AS Suc_id,
+           D.Articulo_Id, CAST(D.Detalle_Pedido AS decimal(18,4)) AS Cantidad, CAST(D.Detalle_Precio_Unit AS decimal(18,4)) AS Precio_Unitario
+    FROM Exp_Detalle_Pedido_Eco D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.NumeroOrden = @NumeroOrden
+END
+GO

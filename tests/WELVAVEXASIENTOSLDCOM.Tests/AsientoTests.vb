@@ -83,10 +83,10 @@ Public Class AsientoTests
         Encabezado(3, 0) : Linea(3, "COM_GRA", "", "CC1")
         Dim vAsiento As New TAsiento(Conexion())
 
-        ' A complete entry reaches CON_Asiento_Enviar (not in the sources): its error comes back, the entry is left as it was.
-        Assert.False(vAsiento.Enviar_Asiento("5000|5|5|COM|1|7", False))
-        Assert.Contains("CON_Asiento_Enviar", vAsiento.MSG_Error, StringComparison.OrdinalIgnoreCase)
-        Assert.Equal("GU", Estado(1))
+        ' A complete entry is sent (CON_Asiento_Enviar): marked EN, with its interface code.
+        Assert.True(vAsiento.Enviar_Asiento("5000|5|5|COM|1|7", False), vAsiento.MSG_Error)
+        Assert.Equal("EN", Estado(1))
+        Assert.Equal("COM-1", CStr(Ejecutar("Select Codigo_Interfaz From CON_Asiento_Encabezado Where Emp_Id = 5000 And Asiento_Id = 1")))
 
         ' An unbalanced entry is marked DE and the loop goes on; null accounts mark CN and stop it.
         Assert.False(vAsiento.Enviar_Asiento("5000|5|5|COM|2|7-5000|5|5|COM|3|7", False))
@@ -115,5 +115,26 @@ Public Class AsientoTests
         Assert.Equal("CC1,CC9", CStr(Ejecutar("Select Min(Asiento_CC_Conta) + ',' + Max(Asiento_CC_Conta) From CON_Asiento_Detalle Where Emp_Id = 5000 And Asiento_Id = 4 And Asiento_Cuenta_ID = 'VEN_EFECTIVO'")))
         Assert.Equal("", CStr(Ejecutar("Select Asiento_Cuenta_Conta + Asiento_CC_Conta From CON_Asiento_Detalle Where Emp_Id = 5000 And Asiento_Id = 4 And Asiento_Cuenta_ID = 'VEN_TARJETA'")))
         Assert.Equal("1101 Caja", CStr(Ejecutar("Select Asiento_Cuenta_Conta + ' ' + Asiento_Cuenta_Conta_Nombre From CON_Asiento_Definicion Where Emp_Id = 5000 And Asiento_Cuenta_Id = 'VEN_EFECTIVO'")))
+    End Sub
+
+    <Fact>
+    Public Sub Generar_junta_las_lineas_sueltas_de_la_sucursal_en_un_asiento_por_tipo()
+        LimpiarAsientos()
+        For Each vLinea In {"'FACT_CON', 'DEB', 100", "'FACT_CON', 'CRE', 100", "'COM', 'DEB', 40"}
+            Ejecutar("Insert Into CON_Asiento_Detalle (Emp_Id, Cadena_id, Suc_id, Asiento_Tipo, Asiento_DEBCRE, Asiento_Monto, Asiento_Documento, Asiento_Cierre_id) " &
+                     "Select 5000, 5, 5, " & vLinea & ", 'F-1', 0")
+        Next
+        Dim vAsiento As New TAsiento(Conexion())
+        vAsiento.Col.Emp_id = 5000
+        vAsiento.Col.Usuario_Crea = 7
+
+        Assert.True(vAsiento.Generar_Asiento("5", ""), vAsiento.MSG_Error)
+
+        Assert.Equal("GU", CStr(Ejecutar("Select Asiento_Estado From CON_Asiento_Encabezado Where Emp_Id = 5000 And Asiento_Tipo = 'FACT_CON' And Asiento_Id = 1")))
+        Assert.Equal("DE", Estado(1))
+        Assert.Equal(0, CInt(Ejecutar("Select Count(*) From CON_Asiento_Detalle Where Emp_Id = 5000 And Asiento_Id Is Null")))
+        ' The balanced one can be sent as it is.
+        Assert.True(vAsiento.Enviar_Asiento("5000|5|5|FACT_CON|1|7", False), vAsiento.MSG_Error)
+        Assert.Equal("EN", CStr(Ejecutar("Select Asiento_Estado From CON_Asiento_Encabezado Where Emp_Id = 5000 And Asiento_Tipo = 'FACT_CON'")))
     End Sub
 End Class

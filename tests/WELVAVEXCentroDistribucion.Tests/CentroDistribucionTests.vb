@@ -54,6 +54,21 @@ Public Module Base
                 "VALUES (@p0, 1, 2, 30, 1, 1, 'A1', 4)", pEmpresa)
     End Sub
 
+    ''' <summary>Article A1: 10 in the CEDI's warehouse 1 (branch 1), none in transit to branch 2.</summary>
+    Public Sub Existencias(pEmpresa As Integer)
+        Escalar("INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) VALUES (@p0, 1, 1, 'A1', 10, 0)", pEmpresa)
+        Escalar("INSERT INTO Articulo_x_Compra (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxC_Transito) VALUES (@p0, 2, 1, 'A1', 0)", pEmpresa)
+        Escalar("INSERT INTO Articulo (Emp_Id, Articulo_Id, Articulo_Nombre) VALUES (@p0, 'A1', 'Arroz')", pEmpresa)
+    End Sub
+
+    Public Function Existencia_CEDI(pEmpresa As Integer) As Double
+        Return CDbl(Escalar("SELECT AxB_Existencia FROM Articulo_X_Bodega WHERE Emp_Id = @p0 AND Suc_Id = 1 AND Bodega_Id = 1", pEmpresa))
+    End Function
+
+    Public Function Transito(pEmpresa As Integer) As Double
+        Return CDbl(Escalar("SELECT AxC_Transito FROM Articulo_x_Compra WHERE Emp_Id = @p0 AND Suc_Id = 2", pEmpresa))
+    End Function
+
     Public Function Tiempo(pEmpresa As Integer, pEstado As String, pUsuario As Integer) As TDespachoTiempo
         Dim vTiempo As New TDespachoTiempo(Conexion())
         With vTiempo.Col
@@ -167,5 +182,125 @@ Public Class GuiaTests
         Assert.False(vGuia.Insert())
         Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Guia_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
         Assert.Equal("AP/0", Estado_Despacho(vEmpresa))
+    End Sub
+
+    <Fact>
+    Public Sub La_guia_aplicada_pone_sus_despachos_en_ruta_y_al_liquidarla_lo_devuelto_vuelve_al_CEDI()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AP", "FI", 5)
+        Existencias(vEmpresa)
+        Escalar("UPDATE Articulo_X_Bodega SET AxB_Existencia = 6 WHERE Emp_Id = @p0", vEmpresa)
+        Escalar("UPDATE Articulo_x_Compra SET AxC_Transito = 4 WHERE Emp_Id = @p0", vEmpresa)
+        Dim vGuia = Guia(vEmpresa, True)
+        Assert.True(vGuia.Insert(), vGuia.MSG_Error)
+
+        vGuia.Col.Usuario_Aplica = 7
+        Assert.True(vGuia.Aplicar(), vGuia.MSG_Error)
+        Assert.Equal("TR/1", Estado_Despacho(vEmpresa))
+        Assert.Equal("AP", CStr(Escalar("SELECT Guia_Estado FROM Inv_Guia_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+
+        ' One unit came back on the truck.
+        Escalar("INSERT INTO Inv_Guia_Devolucion (Emp_id, Guia_id, CEDI_id, Suc_id, Pedido_id, SubPedido_id, Articulo_id, Cantidad_Devuelta) " &
+                "VALUES (@p0, 1, 1, 2, 30, 1, 'A1', 1)", vEmpresa)
+        Assert.True(vGuia.Liquidar(1, 7, 1, Nothing), vGuia.MSG_Error)
+        Assert.Equal("LI", CStr(Escalar("SELECT Guia_Estado FROM Inv_Guia_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(7.0, Existencia_CEDI(vEmpresa))
+        Assert.Equal(3.0, Transito(vEmpresa))
+    End Sub
+End Class
+
+''' <summary>The CEDI monitor list, applying a dispatch and its print (TDespacho over Inv_Despacho_List, _SubPed_Aplicar, _IMP).</summary>
+Public Class DespachoAplicarTests
+
+    Private Function Despacho_Clave(pEmpresa As Integer) As TDespacho
+        Dim vDespacho As New TDespacho(Conexion())
+        With vDespacho.Col
+            .Emp_Id = pEmpresa
+            .CEDI_Id = 1
+            .Suc_Id = 2
+            .Pedido_Id = 30
+            .SubPedido_Id = 1
+            .Usuario_Aplica = 7
+        End With
+        Return vDespacho
+    End Function
+
+    <Fact>
+    Public Sub Un_despacho_se_lista_se_aplica_saliendo_del_CEDI_al_transito_y_se_imprime()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AU", "FI", 5)
+        Escalar("UPDATE Inv_Despacho_Encabezado SET Desp_Fecha_Prepara = @p1 WHERE Emp_Id = @p0", vEmpresa, Today)
+        Escalar("UPDATE Inv_Despacho_Detalle SET Detalle_Cantidad_Auditada = 3, Detalle_Estado = 'AU' WHERE Emp_Id = @p0", vEmpresa)
+        Existencias(vEmpresa)
+
+        Dim vLista = Despacho_Clave(vEmpresa)
+        Dim vParam As New ParamFilter()
+        vParam.Empresa = vEmpresa : vParam.CEDI = 1 : vParam.FechaDesde = Today : vParam.FechaHasta = Today : vParam.Estado = ""
+        Assert.True(vLista.List(vParam), vLista.MSG_Error)
+        Assert.Equal(1, vLista.Data.Tables("Monitor").Rows.Count)
+        Assert.Equal("AU", CStr(vLista.Data.Tables("Monitor").Rows(0)("Desp_Estado")))
+
+        Dim vAplicar = Despacho_Clave(vEmpresa)
+        Assert.True(vAplicar.Aplicar(0), vAplicar.MSG_Error)
+        Assert.Equal("AP", CStr(Escalar("SELECT Desp_Estado FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(3.0, CDbl(Escalar("SELECT Desp_Despachado_Cantidad FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(7.0, Existencia_CEDI(vEmpresa))
+        Assert.Equal(3.0, Transito(vEmpresa))
+
+        Dim vImprimir = Despacho_Clave(vEmpresa)
+        Assert.True(vImprimir.Imprimir(), vImprimir.MSG_Error)
+        Dim vFila = vImprimir.Data.Tables("Despacho").Rows(0)
+        Assert.Equal("A1", CStr(vFila("Articulo_Id")))
+        Assert.Equal("Arroz", CStr(vFila("Articulo_Nombre")))
+        Assert.Equal(3.0, CDbl(vFila("Detalle_Cantidad_Auditada")))
+
+        ' A second apply finds it applied and moves nothing.
+        Assert.False(Despacho_Clave(vEmpresa).Aplicar(0))
+        Assert.Equal(7.0, Existencia_CEDI(vEmpresa))
+    End Sub
+End Class
+
+''' <summary>Applying a distribution (TDistribucion.Aplicar over Inv_Distribucion_Aplicar).</summary>
+Public Class DistribucionTests
+
+    Private Function Tabla(pNombres As String(), ParamArray pValores As Object()) As DataSet
+        Dim vTabla As New DataTable()
+        For Each vNombre In pNombres
+            vTabla.Columns.Add(vNombre)
+        Next
+        vTabla.Rows.Add(pValores)
+        Dim vDatos As New DataSet()
+        vDatos.Tables.Add(vTabla)
+        Return vDatos
+    End Function
+
+    <Fact>
+    Public Sub La_distribucion_aplicada_saca_del_CEDI_lo_de_cada_sucursal_y_lo_pone_en_transito()
+        Dim vEmpresa = Empresa_Nueva()
+        Existencias(vEmpresa)
+        Escalar("INSERT INTO Inv_Dist_Encabezado (Emp_Id, Suc_Id, Dist_Id, Dist_Estado) VALUES (@p0, 1, 5, 'GU')", vEmpresa)
+
+        Dim vDistribucion As New TDistribucion(Conexion())
+        With vDistribucion.Col
+            .Emp_id = vEmpresa
+            .Suc_id = 1
+            .Dist_id = 5
+            .Estado = "AP"
+            .Usuario_Aplica = 7
+            .Fecha_Aplica = Now
+            .Fecha_PreDistribucion = Now
+            .DsArtDetalle = Tabla({"Articulo_id", "Detalle_Cantidad", "Detalle_Cantidad_Dist"}, "A1", 10, 4)
+            .DsPedDetalle = Tabla({"Destino", "Articulo_id", "Tipo", "Detalle_Cantidad", "Detalle_Existencia", "Detalle_PVD"}, 2, "A1", 0, 4, 0, 0)
+        End With
+        Assert.True(vDistribucion.Aplicar(), vDistribucion.MSG_Error)
+
+        Assert.Equal("AP", CStr(Escalar("SELECT Dist_Estado FROM Inv_Dist_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(6.0, Existencia_CEDI(vEmpresa))
+        Assert.Equal(4.0, Transito(vEmpresa))
+        Assert.Equal(4.0, CDbl(Escalar("SELECT Detalle_Cantidad_Dist FROM Inv_Dist_Detalle_Art WHERE Emp_Id = @p0", vEmpresa)))
+
+        ' Applied once, a second try is refused before anything moves.
+        Assert.False(vDistribucion.Aplicar())
+        Assert.Equal(6.0, Existencia_CEDI(vEmpresa))
     End Sub
 End Class

@@ -176,3 +176,35 @@ Public Class RepartidorTests
         Assert.Equal(2, CInt(Escalar("SELECT COUNT(*) FROM Exp_Repartidor WHERE Emp_id = @p0 AND CC_Id = @p1", vEmpresa, vCC)))
     End Sub
 End Class
+
+''' <summary>The time analysis of an order (TExpAnalisisTiemposPorOrdenPAR over Exp_Analiza_Tiempo_Ordenes_Par).</summary>
+Public Class AnalisisTiemposTests
+
+    <Fact>
+    Public Sub El_analisis_da_cada_etapa_de_la_orden_con_su_duracion_y_su_retraso()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vInicio = New Date(2026, 3, 2, 10, 0, 0)
+        Escalar("INSERT INTO Exp_Orden_Encabezado_Par (Emp_Id, CC_Id, Orden_Id, Orden_Suc_Factura, Orden_Inicio_Registro, Orden_Fin_Registro, " &
+                "Orden_Fec_Despacho) VALUES (@p0, 1, 8, 2, @p1, @p2, @p3)", vEmpresa, vInicio, vInicio.AddMinutes(5), vInicio.AddMinutes(45))
+        ' Ten minutes to take an order, half an hour to dispatch it.
+        Escalar("INSERT INTO Exp_Tiempo (Emp_id, Estatus_Id, Tiempo_Maximo, Tiempo_Cambio) VALUES (@p0, 'O', @p1, @p1)", vEmpresa, New Date(1900, 1, 1, 0, 10, 0))
+        Escalar("INSERT INTO Exp_Tiempo (Emp_id, Estatus_Id, Tiempo_Maximo, Tiempo_Cambio) VALUES (@p0, 'D', @p1, @p1)", vEmpresa, New Date(1900, 1, 1, 0, 30, 0))
+
+        Dim vAnalisis As New TExpAnalisisTiemposPorOrdenPAR(Conexion())
+        vAnalisis.Col.Emp_Id = CShort(vEmpresa)
+        vAnalisis.Col.CC_id = 1
+        vAnalisis.Col.Orden_Id = 8
+        Assert.True(vAnalisis.Exp_Analiza_Tiempo_Ordenes_Par())
+        Dim vEtapas = vAnalisis.Lista()
+
+        Assert.NotNull(vEtapas)
+        ' Invoicing has not started: taking the order, dispatch and invoicing (still open) are listed.
+        Assert.Equal({"O", "D", "F"}, vEtapas.Select(Function(e) e.Estatus).ToArray())
+        Assert.Equal(TimeSpan.FromMinutes(5), vEtapas(0).DuroTS)
+        Assert.Equal("NO", vEtapas(0).Retraso)
+        Assert.Equal(TimeSpan.FromMinutes(40), vEtapas(1).DuroTS)
+        Assert.Equal("SI", vEtapas(1).Retraso)
+        Assert.Equal(TimeSpan.FromMinutes(10), vEtapas(1).DiferenciaTS)
+        Assert.Equal("Totales", CStr(Escalar("SELECT Estatus FROM Exp_Analisis_Tiempos_PAR WHERE Emp_Id = @p0 AND Orden_Id = 8", vEmpresa)))
+    End Sub
+End Class
