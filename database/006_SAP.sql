@@ -304,7 +304,8 @@ CREATE TABLE Parametro_Cadena (
     Emp_Id int NULL,
     Cadena_Id int NULL,
     Parametro_Nombre varchar(255) NULL,
-    Parametro_Fec_Actualizacion varchar(255) NULL
+    Parametro_Fec_Actualizacion varchar(255) NULL,
+    Consecutivo int NULL
 )
 GO
 -- Vendedor (created in 001_Seguridad.sql): the columns 006 TCatalogo.Vendedor_Actualiza writes and

@@ -42,6 +42,7 @@ CREATE TABLE Inv_Despacho_Encabezado (
     Desp_Estado_Despacho varchar(2) NULL,
     Desp_Usuario_Conteo int NULL,
     Desp_Fecha_Fin_Preparado datetime NULL,
+    Desp_Tiempo_Preparacion varchar(200) NULL,
     PRIMARY KEY (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id)
 )
 GO

@@ -19,6 +19,7 @@ CREATE TABLE Articulo_x_Sucursal (
     AxS_Margen5 float NULL,
     AxS_Margen6 float NULL,
     AxS_Activo_Venta bit NULL,
+    AXS_Ultimo_Costo float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Articulo_Id)
 )
 GO

@@ -457,3 +457,103 @@ CREATE TABLE Pl_TipoPlanilla (
     Usuario_Fecha_Actualiza datetime NOT NULL DEFAULT '19000101'
 )
 GO
+-- CB_BancosInterfazNotas: TCBInterfazNotas (TRegCBInterfazNotas).
+CREATE TABLE CB_BancosInterfazNotas (
+    Empresa int NOT NULL,
+    ID varchar(200) NOT NULL,
+    Tipo varchar(200) NOT NULL,
+    Cuenta int NOT NULL,
+    Fecha datetime NULL,
+    Monto decimal(18,4) NULL,
+    Concepto varchar(200) NULL,
+    Terminado bit NULL,
+    Modulo int NULL,
+    IDDocum varchar(200) NULL,
+    CONSTRAINT PK_CB_BancosInterfazNotas PRIMARY KEY (Empresa, ID, Tipo, Cuenta)
+)
+GO
+-- CB_BancosInterfazNotasDetalle: TCBInterfazNotasDetalle (TRegCBInterfazNotasDetalle).
+CREATE TABLE CB_BancosInterfazNotasDetalle (
+    Empresa int NOT NULL,
+    Nota varchar(200) NOT NULL,
+    Linea int NOT NULL,
+    CtaContable int NULL,
+    Credito bit NULL,
+    Monto float NULL,
+    Descripcion varchar(200) NULL,
+    Centro_Costo int NULL,
+    CONSTRAINT PK_CB_BancosInterfazNotasDetalle PRIMARY KEY (Empresa, Nota, Linea)
+)
+GO
+-- CB_BancosDetalleInterfazAuxiliares: TCBDetalleInterfazAuxiliares (TRegCBDetalleInterfazAuxiliares).
+CREATE TABLE CB_BancosDetalleInterfazAuxiliares (
+    Empresa int NOT NULL,
+    Cheque int NULL,
+    Num_Linea int NULL,
+    Cuenta_Contable int NULL,
+    Credito bit NULL,
+    Monto float NULL,
+    Descripcion varchar(200) NULL,
+    Centro_Costo int NULL
+)
+GO
+-- CB_ParamCorreo: TParamCorreo (TRegParamCorreo).
+CREATE TABLE CB_ParamCorreo (
+    Empresa int NOT NULL,
+    Servidor varchar(200) NULL,
+    Puerto int NULL,
+    Usuario varchar(200) NULL,
+    Clave varchar(200) NULL,
+    CorreoSalida varchar(200) NULL,
+    Asunto varchar(200) NULL,
+    CorreoSalida_CxP varchar(200) NULL,
+    Asunto_CxP_Pagos varchar(200) NULL,
+    Asunto_CxP_Notas varchar(200) NULL,
+    Carpeta_Adic varchar(200) NULL,
+    CorreoSalida_CxC varchar(200) NULL,
+    Asunto_CxC varchar(200) NULL,
+    Exchange bit NULL,
+    Tiempo_Espera int NULL,
+    CorreoCopia varchar(200) NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_CB_ParamCorreo PRIMARY KEY (Empresa)
+)
+GO
+-- CB_BitacoraGeneral: TBitacoraGeneral (TRegBitacoraGeneral).
+CREATE TABLE CB_BitacoraGeneral (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Caja_Id int NULL,
+    TipoDoc_Id int NULL,
+    Documento_Id bigint NULL,
+    Usuario_Id int NULL,
+    Articulo_Id varchar(200) NULL,
+    Tipo varchar(200) NULL,
+    Fecha datetime NULL,
+    Dato1 varchar(200) NULL,
+    Dato2 varchar(200) NULL,
+    Dato3 varchar(200) NULL,
+    Sincroniza bit NULL,
+    tipo_mov varchar(200) NULL,
+    tipo_doc varchar(200) NULL,
+    Documento varchar(200) NULL,
+    Comentario varchar(200) NULL,
+    empresa int NULL,
+    modulo varchar(200) NULL,
+    Usuario varchar(200) NULL
+)
+GO
+-- CB_Contabilidad: TContabilidad (TRegContabilidad).
+CREATE TABLE CB_Contabilidad (
+    Empresa int NOT NULL,
+    Nombre varchar(200) NULL,
+    Inicio datetime NULL,
+    Fecha datetime NULL,
+    Aplica bit NULL,
+    Usuario varchar(200) NULL,
+    Numero int NULL,
+    CONSTRAINT PK_CB_Contabilidad PRIMARY KEY (Empresa)
+)
+GO

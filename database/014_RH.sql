@@ -80,3 +80,116 @@ CREATE TABLE RH_CargaAumento_Excel_Detalle (
     CONSTRAINT PK_RH_CargaAumento_Excel_Detalle PRIMARY KEY (Empresa, Id, Empleado)
 )
 GO
+-- USP_Cnf_PreLiquidacionSalDevengados: TPreLiquidacionSalDevengados (TRegPreLiquidacionSalDevengados).
+CREATE TABLE USP_Cnf_PreLiquidacionSalDevengados (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Mes int NOT NULL,
+    Ano int NULL,
+    SalarioDiario decimal(18,4) NULL,
+    SalarioMes decimal(18,4) NULL,
+    AcumCesantia decimal(18,4) NULL,
+    AcumVacaciones decimal(18,4) NULL,
+    DiasLaborados decimal(18,4) NULL,
+    CONSTRAINT PK_USP_Cnf_PreLiquidacionSalDevengados PRIMARY KEY (Empresa, Empleado, Mes)
+)
+GO
+-- RH_Permisos: TPermisos (TRegPermisos).
+CREATE TABLE RH_Permisos (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Numero int NOT NULL,
+    Tipo varchar(200) NULL,
+    Desde datetime NULL,
+    Hasta datetime NULL,
+    DiasAAplicar decimal(18,4) NULL,
+    DiasSaldo decimal(18,4) NULL,
+    Motivo varchar(200) NULL,
+    Estado varchar(200) NULL,
+    idDetalleAP int NULL,
+    Info_Desde datetime NULL,
+    Info_Hasta datetime NULL,
+    Version varchar(200) NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_RH_Permisos PRIMARY KEY (Empresa, Empleado, Numero)
+)
+GO
+-- RH_categoriasap: TCategoriasAP (TRegCategoriasAP).
+CREATE TABLE RH_categoriasap (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Numero int NOT NULL,
+    CategoriaOrigen int NULL,
+    CategoriaDestino int NULL,
+    SalarioAnterior decimal(18,4) NULL,
+    SalarioActual decimal(18,4) NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_RH_categoriasap PRIMARY KEY (Empresa, Empleado, Numero)
+)
+GO
+-- USP_Cnf_HorasNoLaboradas: THorasNoLaboradas (TRegHorasNoLaboradas).
+CREATE TABLE USP_Cnf_HorasNoLaboradas (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Numero int NOT NULL,
+    Fecha datetime NOT NULL,
+    Horas decimal(18,4) NULL,
+    Motivo varchar(200) NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_USP_Cnf_HorasNoLaboradas PRIMARY KEY (Empresa, Empleado, Numero, Fecha)
+)
+GO
+-- RH_Suspencion: TSuspension (TRegSuspension).
+CREATE TABLE RH_Suspencion (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Numero int NOT NULL,
+    Desde datetime NULL,
+    Hasta datetime NULL,
+    DiasAAplicar decimal(18,4) NULL,
+    DiasSaldo decimal(18,4) NULL,
+    Estado varchar(200) NULL,
+    Motivo varchar(200) NULL,
+    idDetalleAP int NULL,
+    Info_Desde datetime NULL,
+    Info_Hasta datetime NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_RH_Suspencion PRIMARY KEY (Empresa, Empleado, Numero)
+)
+GO
+-- RH_CambioPuestos: TCambioPuestos (TRegCambioPuestos).
+CREATE TABLE RH_CambioPuestos (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    Numero int NOT NULL,
+    PuestoAnterior int NULL,
+    PuestoActual int NULL,
+    Usuario_Modifica varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    CONSTRAINT PK_RH_CambioPuestos PRIMARY KEY (Empresa, Empleado, Numero)
+)
+GO
+-- USP_Cnf_PreLiquidacionSalario: TPreLiquidacionSalario (TRegPreLiquidacionSalario).
+CREATE TABLE USP_Cnf_PreLiquidacionSalario (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    IngresoDeduccion int NULL,
+    Tipo varchar(200) NULL,
+    Monto decimal(18,4) NULL,
+    CONSTRAINT PK_USP_Cnf_PreLiquidacionSalario PRIMARY KEY (Empresa, Empleado)
+)
+GO
+-- USP_Cnf_PreLiquidacionCXC: TPreLiquidacionCXC (TRegPreLiquidacionCXC).
+CREATE TABLE USP_Cnf_PreLiquidacionCXC (
+    Empresa int NOT NULL,
+    Empleado int NOT NULL,
+    TipoCXC int NULL,
+    Monto decimal(18,4) NULL,
+    Beneficiario_CXC varchar(200) NULL,
+    CONSTRAINT PK_USP_Cnf_PreLiquidacionCXC PRIMARY KEY (Empresa, Empleado)
+)
+GO

@@ -253,7 +253,8 @@ CREATE TABLE FE_Identificacion_Tributaria (
 GO
 CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
-    SubDoc_Tipo_Es_Sucursal_FE bit NULL
+    SubDoc_Tipo_Es_Sucursal_FE bit NULL,
+    SubDoc_Tipo_Nombre varchar(200) NULL
 )
 GO
 CREATE TABLE Receptor (

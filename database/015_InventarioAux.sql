@@ -25,6 +25,7 @@ CREATE TABLE INV_Pedidos_Esp_Detalle (
     Articulo_Nombre varchar(255) NULL,
     Detalle_TipoLinea varchar(10) NULL,
     Detalle_Cantidad float NULL,
+    Detalle_Sugerido float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Pedido_Id, Detalle_Id)
 )
 GO

@@ -73,7 +73,10 @@ CREATE TABLE Monedero_Tarjetas (
     MonederoTarj_Categoria int NULL,
     MonederoTarj_Descripcion varchar(255) NULL,
     MonederoTarj_Usuario_Id int NULL,
-    Monedero_Tarj_Fec_Actualizacion datetime NULL
+    Monedero_Tarj_Fec_Actualizacion datetime NULL,
+    MonederoTarj_Acumulado int NULL,
+    MonederoTarj_Cancelado float NULL,
+    MonederoTarj_Cliente_Id int NULL
 )
 GO
 CREATE TABLE Monedero_Tarjetas_Mov (

@@ -106,6 +106,8 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
     Orden_Id int NOT NULL,
     Repartidor_Id int NULL,
     Estatus_id varchar(1) NULL,
+    Orden_Inicio_Registro datetime NULL,
+    Orden_Total float NULL,
     PRIMARY KEY (Emp_Id, CC_Id, Orden_Id)
 )
 GO
@@ -115,6 +117,10 @@ CREATE TABLE Exp_Orden_Encabezado (
     Orden_Id int NOT NULL,
     Repartidor_Id int NULL,
     Estatus_Id varchar(1) NULL,
+    Cliente_Id int NULL,
+    Orden_Inicio_Registro datetime NULL,
+    Orden_Total float NULL,
+    Zona_Id int NULL,
     PRIMARY KEY (Emp_Id, CC_Id, Orden_Id)
 )
 GO

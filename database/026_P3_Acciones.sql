@@ -60,6 +60,8 @@ CREATE TABLE RH_Parametros_Autogestion (
     CorreoSalida varchar(200) NULL,
     CorreoAsunto varchar(200) NULL,
     CorreoDestinatarioEnvios varchar(200) NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    Usuario_Modifica varchar(200) NULL,
     CONSTRAINT PK_RH_Parametros_Autogestion PRIMARY KEY (Empresa)
 )
 GO

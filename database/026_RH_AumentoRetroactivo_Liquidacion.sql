@@ -113,6 +113,20 @@ CREATE TABLE Pl_LibroSalarios (
     Ingresos decimal(18,2) NULL,
     Ingresos_Moneda_Extranjera decimal(18,2) NULL,
     DiasLaborados decimal(18,2) NULL,
+    Area int NULL,
+    Deducciones_Moneda_Extranjera money NULL,
+    Depto int NULL,
+    DiasIns money NULL,
+    Extraordinario money NULL,
+    Extraordinario_Moneda_Extranjera money NULL,
+    MontoSeguroObligatorio money NULL,
+    Oficina int NULL,
+    Renta_Moneda_Extranjera money NULL,
+    Seccion int NULL,
+    Subsidios money NULL,
+    Subsidios_Moneda_Extranjera money NULL,
+    Usuario_Fecha_Actualiza datetime NULL,
+    Usuario_Modifica varchar(200) NULL,
     CONSTRAINT PK_Pl_LibroSalarios PRIMARY KEY (Empresa, Empleado, Ano, Mes)
 )
 GO

@@ -13,6 +13,22 @@ CREATE TABLE PL_Ingresos_Deducciones (
     Prioridad int NULL,
     Usuario_Modifica varchar(50) NULL,
     Usuario_Fecha_Actualiza datetime NULL,
+    Anos_Minimos int NULL,
+    Anos_Tope int NULL,
+    Anualidad bit NULL,
+    AplicaAsociacion bit NULL,
+    AplicaLibroSal bit NULL,
+    AplicaRenta bit NULL,
+    Centro_Costo int NULL,
+    Centro_Costo2 int NULL,
+    Centro_Costo3 int NULL,
+    Centro_Costo4 int NULL,
+    Centro_Costo5 int NULL,
+    CtaContable int NULL,
+    Excluido_CS bit NULL,
+    MontoMaximoDeduccion money NULL,
+    Nombre varchar(200) NULL,
+    TipoClasificacion varchar(200) NULL,
     CONSTRAINT PK_PL_Ingresos_Deducciones PRIMARY KEY (Empresa, Id, Tipo)
 )
 GO
