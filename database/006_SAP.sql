@@ -320,3 +320,51 @@ ALTER TABLE Vendedor ADD Vendedor_Nombre_Completo varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Activo bit NULL
 GO
+-- Counters and functions (issue 33)
+-- Contador_Cadena: the counters of CU_Contador_Cadena_Control, per company, chain and name
+-- (CLIENTE, PROVEEDOR, VENDEDOR); Valor is the last number given.
+CREATE TABLE Contador_Cadena (
+    Emp_Id int NOT NULL,
+    Cadena_Id int NOT NULL,
+    Nombre varchar(50) NOT NULL,
+    Valor int NOT NULL,
+    PRIMARY KEY (Emp_Id, Cadena_Id, Nombre)
+)
+GO
+CREATE PROCEDURE dbo.CU_Contador_Cadena_Control @Emp_Id int, @Cadena_Id int, @Nombre varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Contador_Cadena SET Valor = Valor + 1 WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO Contador_Cadena (Emp_Id, Cadena_Id, Nombre, Valor) VALUES (@Emp_Id, @Cadena_Id, @Nombre, 1)
+    SELECT Valor FROM Contador_Cadena WHERE Emp_Id = @Emp_Id AND Cadena_Id = @Cadena_Id AND Nombre = @Nombre
+END
+
+-- 006_WELVAVEXSAP/src/TAsientos.vb:126
+CREATE TABLE Cadena_Tipo_Asientos (
+    Tipo_Asiento_id int NULL,
+    Tipo_Asiento_Descripcion varchar(255) NULL,
+    Emp_id int NULL,
+    Cadena_id int NULL,
+    Tipo_Asiento_Def varchar(255) NULL
+)
+GO
+-- 006_WELVAVEXSAP/src/TCatalogo.vb:1678
+CREATE TABLE Categoria_Proveedor (
+    Categoria_id int NULL,
+    Emp_Id int NULL,
+    Categoria_Nombre varchar(255) NULL,
+    Categoria_Fec_Actualizacion datetime NULL
+)
+GO
+-- 006_WELVAVEXSAP/src/TDeposito.vb:65
+CREATE TABLE Deposito_Encargado (
+    Encargado_Nombre varchar(255) NULL,
+    Emp_Id int NULL,
+    Encargado_Id int NULL,
+    Encargado_Tipo varchar(255) NULL,
+    Encargado_Identificacion varchar(255) NULL,
+    Encargado_Fec_Actualizacion datetime NULL,
+    Encargado_Activo bit NULL
+)
+GO

@@ -20,6 +20,10 @@ CREATE OPERATOR & (LEFTARG = boolean, RIGHTARG = boolean, FUNCTION = sql_bool_an
 CREATE FUNCTION sql_int_like(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
 CREATE OPERATOR ~~ (LEFTARG = integer, RIGHTARG = text, FUNCTION = sql_int_like);
 
+-- a number column equal to a text column (a parameter's value): SQL Server converts the text
+CREATE FUNCTION sql_int_eq_citext(integer, citext) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text = $2::text';
+CREATE OPERATOR = (LEFTARG = integer, RIGHTARG = citext, FUNCTION = sql_int_eq_citext);
+
 -- '+' between strings, and datetime + days
 CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 CREATE FUNCTION sql_add_days(timestamp, numeric) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1 + $2 * interval ''1 day''';
@@ -31,6 +35,8 @@ CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql VOLATILE AS 'SELECT clo
 CREATE FUNCTION sql_isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION sql_isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2 <> 0)';
 CREATE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
+-- RIGHT of a number takes its text, as SQL Server converts it
+CREATE FUNCTION "right"(integer, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT right($1::text, $2)';
 CREATE FUNCTION charindex(text, text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT strpos($2, $1)';
 CREATE FUNCTION charindex(text, text, integer) RETURNS integer LANGUAGE sql IMMUTABLE
   AS 'SELECT CASE WHEN strpos(substr($2, $3), $1) = 0 THEN 0 ELSE strpos(substr($2, $3), $1) + greatest($3, 1) - 1 END';
@@ -92,7 +98,7 @@ BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $$;
 -- sql_information_schema): the tables and views of the database, their columns with the names CREATE TABLE gave them
 CREATE SCHEMA sys;
 CREATE VIEW sys.objects AS SELECT c.oid::integer AS object_id, c.relname::citext AS name, (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::citext AS type
-  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v') AND c.relname <> 'sqlserver_columns';
+  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v') AND c.relname NOT IN ('sqlserver_columns', 'sqlserver_procedures');
 CREATE VIEW sys.columns AS SELECT o.object_id, coalesce(s.name, a.attname)::citext AS name, a.attnum::integer AS column_id
   FROM sys.objects o JOIN pg_attribute a ON a.attrelid = o.object_id::oid AND a.attnum > 0 AND NOT a.attisdropped
   LEFT JOIN sqlserver_columns s ON s.tbl = o.name::text AND s.col = a.attname;
@@ -108,3 +114,8 @@ CREATE TABLE msdb.syscategories (category_id integer, name citext);
 CREATE TABLE msdb.sysjobs (job_id uuid, name citext, category_id integer);
 CREATE TABLE msdb.sysjobhistory (instance_id integer, job_id uuid, step_id integer, step_name citext, run_status integer, run_date integer,
   run_time integer, run_duration integer, message citext, server citext);
+
+-- CREATE PROCEDURE and CREATE FUNCTION keep their T-SQL text here (Procedures.cs)
+CREATE TABLE sqlserver_procedures (name text PRIMARY KEY, kind text, definition text);
+-- STRING_SPLIT(text, separator): its column value
+CREATE FUNCTION string_split(text, text) RETURNS TABLE (value citext) LANGUAGE sql IMMUTABLE AS 'SELECT * FROM string_to_table($1, $2)';
