@@ -92,7 +92,7 @@ CREATE FUNCTION dbo.FN_Seg_EmpCad_x_Usuario(@Usuario_Id int) RETURNS TABLE AS RE
     LEFT JOIN Seg_Cadena_x_Usuario X ON X.Emp_Id = C.Emp_Id AND X.Cadena_Id = C.Cadena_Id AND X.Usuario_Id = U.Usuario_Id
     WHERE U.Usuario_Id = @Usuario_Id
 )
-
+GO
 -- 004_WELVAVEXSeguridad/src/TSegMenuOpcionesXPerfil.cs:38
 CREATE TABLE Seg_MenuOpciones (
     Opcion_Nombre varchar(255) NULL,

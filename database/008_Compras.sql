@@ -116,15 +116,13 @@ CREATE TABLE Proveedor_Agencia (
 GO
 -- Articulo_x_Proveedor_Agencia: an article's cost at a supplier agency.
 CREATE TABLE Articulo_x_Proveedor_Agencia (
-    AxPA_Impuesto_Especifico float NULL, AxPA_Monto_Estiba float NULL, Cotizacion_Cliente varchar(255) NULL,
+    AxPA_Impuesto_Especifico float NULL, Cotizacion_Cliente varchar(255) NULL,
     Emp_Id int NOT NULL,
     Articulo_Id varchar(50) NOT NULL,
     Prov_Id int NOT NULL,
     Agencia_Id int NOT NULL,
     AxPA_Costo float NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id),
     AxPA_Bonificacion_Monto float NULL,
-    AxPA_Impuesto_Especifico float NULL,
     AxPA_Monto_Estiba float NULL,
     AxPA_Desc_Comercial int NULL,
     AxPA_Desc_Financiero int NULL,
@@ -132,15 +130,7 @@ CREATE TABLE Articulo_x_Proveedor_Agencia (
     AxPA_Factor_Empaque float NULL,
     AxPA_Fec_Actualizacion datetime NULL,
     AxPA_Parte varchar(255) NULL,
-    AxPA_Precio_Maximo decimal(18,4) NULL
-    AxPA_Parte varchar(50) NULL,
-    AxPA_Bonificacion_Monto float NULL,
-    AxPA_Impuesto_Especifico float NULL,
-    AxPA_Monto_Estiba float NULL,
-    AxPA_Desc_Financiero float NULL,
-    AxPA_Desc_Comercial float NULL,
-    AxPA_Factor_Empaque float NULL,
-    AxPA_Disponible bit NULL,
+    AxPA_Precio_Maximo decimal(18,4) NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id)
 )
 GO

@@ -147,9 +147,7 @@ CREATE TABLE Articulo (
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
     Articulo_Fec_Inclusion datetime NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id)
     PRIMARY KEY (Emp_Id, Articulo_Id),
-    Articulo_Limite_Cantidad_Eco float NULL,
     Equivalente_Id varchar(255) NULL,
     Grupo_Obs_ID int NULL
 )
@@ -242,10 +240,9 @@ CREATE TABLE Articulo_Info (
     Articulo_Precio_Maximo decimal(18,4) NULL,
     Articulo_Precio_Maximo_Publico decimal(18,4) NULL,
     Articulo_Venta_Ecommerce bit NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
     Suc_Id int NULL,
     Suc_Nombre varchar(255) NULL,
-    Sustituto_Tipo varchar(255) NULL
+    Sustituto_Tipo varchar(255) NULL,
     Articulo_Distribucion_CEDI bit NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)
 )

@@ -43,7 +43,6 @@ CREATE TABLE Inv_Despacho_Encabezado (
     Desp_Estado_Despacho varchar(2) NULL,
     Desp_Usuario_Conteo int NULL,
     Desp_Fecha_Fin_Preparado datetime NULL,
-    Desp_Tiempo_Preparacion varchar(200) NULL,
     Desp_Peso float NULL,
     Desp_Volumen float NULL,
     Desp_Factura_Directo bit NULL,

@@ -236,14 +236,11 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Promedio_Estacion decimal(18,4) NULL,
     AxB_Activo bit NULL,
     AxB_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id),
     AxB_Cant_Ult_Compra float NULL,
     AxB_Fec_Ult_Compra varchar(255) NULL,
     AxB_Fec_Ult_Entrada varchar(255) NULL,
     AxB_Fec_Ult_Salida varchar(255) NULL,
-    AxB_Fec_Ult_Venta varchar(255) NULL
-    AxB_Fec_Ult_Compra datetime NULL,
-    AxB_Cant_Ult_Compra float NULL,
+    AxB_Fec_Ult_Venta varchar(255) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO
@@ -284,12 +281,10 @@ CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Destino varchar(255) NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
     SubDoc_Tipo_Es_Sucursal_FE bit NULL,
-    SubDoc_Tipo_Nombre varchar(200) NULL
+    SubDoc_Tipo_Nombre varchar(200) NULL,
     SubDoc_Tipo_Consecutivo_Cliente_FE bit NULL,
-    SubDoc_Tipo_Destino varchar(255) NULL,
     SubDoc_Codigo_Interfaz varchar(255) NULL,
-    SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL,
-    SubDoc_Tipo_Nombre varchar(255) NULL
+    SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL
 )
 GO
 CREATE TABLE Receptor (

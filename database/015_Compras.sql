@@ -20,8 +20,7 @@ CREATE TABLE Articulo_x_Compra (
     AxC_Rotacion_Minimo float NULL,
     AxC_Cantidad_Minima float NULL,
     AxC_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id),
-    Consecutivo int NULL
+    Consecutivo int NULL,
     AxC_Fec_Primera_Compra datetime NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )

@@ -153,9 +153,8 @@ CREATE TABLE Factura_Detalle_Pendiente_Entrega (
     Detalle_Cantidad float NULL,
     Detalle_Entregado float NULL,
     Detalle_Domicilio bit NULL,
-    PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id),
     Bodega_Id int NULL,
-    Centro_Id bigint NULL
+    Centro_Id bigint NULL,
     Detalle_Auditada int NULL,
     PRIMARY KEY (Emp_id, TipoDoc_id, Suc_id, Caja_id, Factura_id, Detalle_Id)
 )

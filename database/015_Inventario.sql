@@ -164,7 +164,6 @@ CREATE TABLE Orden_Local_Encabezado (
     Orden_Fecha_Anula datetime NULL, Orden_Usuario_Anula int NULL, Prov_distribuye bit NULL, Orden_Fecha_Entrada_Estimada datetime NULL,
     Orden_Descuento_Financiero float NULL, Orden_Dias_Descuento_Financiero int NULL, Orden_Contador int NULL,
     Orden_Costo_Neto_Dolar float NULL,
-    Orden_Estado_Interfaz varchar(10) NULL,
     Orden_Compra_Dirigida_Id int NULL,
     Pedido_Id int NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)

@@ -76,11 +76,9 @@ CREATE TABLE Monedero_Tarjetas (
     Monedero_Tarj_Fec_Actualizacion datetime NULL,
     MonederoTarj_Acumulado int NULL,
     MonederoTarj_Cancelado float NULL,
-    MonederoTarj_Cliente_Id int NULL
+    MonederoTarj_Cliente_Id int NULL,
     MonederoTarj_Caja_Act varchar(255) NULL,
     MonederoTarj_Caja_Id int NULL,
-    MonederoTarj_Cancelado float NULL,
-    MonederoTarj_Cliente_Id int NULL,
     MonederoTarj_Mon_Compra float NULL,
     MonederoTarj_Suc_Act varchar(255) NULL,
     MonederoTarj_Suc_Id int NULL,

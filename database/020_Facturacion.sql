@@ -1648,7 +1648,17 @@ CREATE TABLE Marca_Comercial (
     Suc_Id smallint NULL,
     Articulo_Activo_Venta bit NULL,
     Marca_Comercial_Id int NULL,
-    Promocion_Cupon_Id int NULL
+    Promocion_Cupon_Id int NULL,
+    Marca_Nombre varchar(200) NULL,
+    Marca_Razon_Social varchar(200) NULL,
+    Marca_Identificacion varchar(200) NULL,
+    Marca_Direccion varchar(200) NULL,
+    Marca_Telefono varchar(200) NULL,
+    Marca_Email varchar(200) NULL,
+    Marca_Fec_Actualizacion datetime NULL,
+    Marca_Permiso_DGI varchar(200) NULL,
+    Marca_Logo_Path varchar(200) NULL,
+    Marca_Logo_Pie_Path varchar(200) NULL
 )
 GO
 

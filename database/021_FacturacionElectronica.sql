@@ -122,7 +122,6 @@ CREATE TABLE Factura_Encabezado (
     Factura_FP_Apartado float NULL,
     Factura_Cedi bit NULL,
     Articulo_id varchar(255) NULL,
-    Tipo_Id int NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -143,33 +142,6 @@ CREATE TABLE Factura_Encabezado (
     Factura_Folio_Electronico varchar(50) NOT NULL DEFAULT '',
     Factura_Clave_Numerica varchar(50) NOT NULL DEFAULT '',
     Factura_FE_IdOrigen bigint NULL,
-    Factura_Autorizacion_DTE varchar(200) NULL,
-    Factura_Descuento float NULL,
-    Factura_Gasto float NULL,
-    Factura_Impuesto float NULL,
-    Factura_Servicios float NULL,
-    Factura_SubTotal float NULL,
-    Factura_Total float NULL,
-    Resolucion_id varchar(200) NULL,
-    SubDoc_Id int NULL,
-    Vendedor_Id int NULL,
-    Factura_Exento float NULL,
-    Factura_FP_Cheque float NULL,
-    Factura_FP_Cupon float NULL,
-    Factura_FP_Efectivo float NULL,
-    Factura_FP_Monedero float NULL,
-    Factura_FP_NotaCredito float NULL,
-    Factura_FP_Tarjeta float NULL,
-    Factura_Gravado float NULL,
-    Factura_Redondeo float NULL,
-    Factura_Total_Sin_Redondeo float NULL,
-    Factura_articulos float NULL,
-    Tipo_Id int NULL,
-    Usuario_Id int NULL,
-    Factura_Exento_Bruto float NULL,
-    Factura_Gravado_Bruto float NULL,
-    Factura_Descuento float NULL,
-    Factura_Impuesto float NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id)
 )
 GO
@@ -219,9 +191,6 @@ CREATE TABLE Factura_Detalle (
     Detalle_Descuento_Monto float NULL,
     Detalle_Impuesto_Monto float NULL,
     Detalle_Impuesto_Porc float NULL,
-    Detalle_Articulo_Nombre varchar(200) NULL,
-    Detalle_Total float NULL,
-    Detalle_Gasto_Monto float NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id)
 )
 GO
@@ -360,9 +329,6 @@ CREATE TABLE Factura_Devolucion (
     Suc_Factura int NOT NULL,
     Caja_Factura int NOT NULL,
     Factura_Id bigint NOT NULL,
-    Devolucion_Numero varchar(200) NULL,
-    Factura_Numero bigint NULL,
-    Serie_Id varchar(200) NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Devolucion_Id, TipoDoc_Factura, Suc_Factura, Caja_Factura, Factura_Id)
 )
 GO

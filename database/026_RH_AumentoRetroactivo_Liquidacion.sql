@@ -85,7 +85,7 @@ CREATE TABLE pl_TipoPlanillaHisto (
     CONSTRAINT PK_pl_TipoPlanillaHisto PRIMARY KEY (empresa, TipoPlanilla, NumNomina)
 )
 GO
--- PL_SalarioHisto: the lines (income "I" / deduction "D" per concept IngresoDeduccion) each closed payroll paid.
+-- PL_SalarioHisto: the lines (income "I" / deduction "D" per concept IngresoDeduccion) each closed payroll paid, with the end of its period.
 CREATE TABLE PL_SalarioHisto (
     empresa int NOT NULL,
     empleado int NOT NULL,
@@ -95,7 +95,8 @@ CREATE TABLE PL_SalarioHisto (
     Tipo varchar(1) NOT NULL,
     Prioridad int NULL,
     Cantidad decimal(18,2) NULL,
-    Monto decimal(18,2) NULL
+    Monto decimal(18,2) NULL,
+    Hasta datetime NULL
 )
 GO
 -- PL_ParametrosPlanilla: the payroll settings of a company (TParametrosPlanilla); Ordinario is the concept of the ordinary salary.

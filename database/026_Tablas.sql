@@ -11,7 +11,7 @@ CREATE TABLE PL_Auditoria (
 GO
 -- pl_Bono14 (TEmpleado.cs:217).
 CREATE TABLE pl_Bono14 (
-    Valor varchar(200) NULL,
+    Valor money NULL,
     Monto money NULL,
     Empresa int NULL,
     Empleado int NULL,
@@ -249,12 +249,12 @@ CREATE TABLE PL_SalarioActual (
     Empleado int NULL,
     TipoPlanilla int NULL,
     Prioridad int NULL,
-    Tipo varchar(200) NULL,
+    Tipo varchar(1) NULL,
     Cantidad money NULL,
     NumNomina int NULL,
     IngresoDeduccion int NULL,
-    Hasta money NULL,
-    IndPorcMonto varchar(200) NULL,
+    Hasta datetime NULL,
+    IndPorcMonto varchar(1) NULL,
     Porcentaje money NULL,
     Monto money NULL,
     Vigencia int NULL,
@@ -380,7 +380,7 @@ CREATE TABLE rh_vacaciones (
     empleado int NULL,
     Numero int NULL,
     Desde datetime NULL,
-    Hasta money NULL,
+    Hasta datetime NULL,
     CantDias float NULL,
     CantPendiente float NULL,
     empresa int NULL

@@ -305,17 +305,6 @@ CREATE TABLE Factura_Detalle_Convenio (
     Factura_Id bigint NULL
 )
 GO
--- Factura_Detalle_Cupon (TRepFact_VentasXArticuloCuponAutomatico.vb:40).
-CREATE TABLE Factura_Detalle_Cupon (
-    Articulo_Id varchar(200) NULL,
-    Emp_Id int NULL,
-    TipoDoc_id int NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Detalle_Id int NULL
-)
-GO
 -- Inv_Bitacora_Ent_Cambio_Costo (TRep_Inv_VariacionCostos.vb:40).
 CREATE TABLE Inv_Bitacora_Ent_Cambio_Costo (
     Articulo_Id varchar(200) NULL,
@@ -370,22 +359,6 @@ CREATE TABLE INV_Demanda_Histo (
     Emp_Id int NULL,
     Suc_Id int NULL,
     Articulo_Id varchar(200) NULL
-)
-GO
--- Marca_Comercial (TRepCotizacionesPendientes.vb:88).
-CREATE TABLE Marca_Comercial (
-    Marca_Nombre varchar(200) NULL,
-    Emp_Id int NULL,
-    Marca_Comercial_Id bigint NULL,
-    Marca_Razon_Social varchar(200) NULL,
-    Marca_Identificacion varchar(200) NULL,
-    Marca_Direccion varchar(200) NULL,
-    Marca_Telefono varchar(200) NULL,
-    Marca_Email varchar(200) NULL,
-    Marca_Fec_Actualizacion datetime NULL,
-    Marca_Permiso_DGI varchar(200) NULL,
-    Marca_Logo_Path varchar(200) NULL,
-    Marca_Logo_Pie_Path varchar(200) NULL
 )
 GO
 -- Monedero_Cobro_Administrativo (TRepFact_CobrosAdministrativos.vb:48).
@@ -494,14 +467,6 @@ CREATE TABLE Taller_Cliente (
     Cliente_Fec_Actualizacion datetime NULL,
     Cliente_Direccion varchar(200) NULL,
     Cliente_Ruta int NULL
-)
-GO
--- Tipo_Articulo (TRepFact_VentasXCategoriaVendedor.vb:228).
-CREATE TABLE Tipo_Articulo (
-    Tipo_Articulo_Nombre varchar(200) NULL,
-    Emp_id int NULL,
-    Tipo_Articulo_Id int NULL,
-    Tipo_Articulo_Fec_Actualizacion datetime NULL
 )
 GO
 -- Tipo_Documento (TRepFact_VentasXVendedorClienteFact.vb:54).

@@ -399,6 +399,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     // ListKey loads the payroll type by Empresa and TipoPlanilla, so Descripcion
@@ -477,6 +478,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     _TipoPlanilla.ListKey();
@@ -566,6 +568,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     _TipoPlanilla.ListKey();
@@ -649,6 +652,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     _TipoPlanilla.ListKey();
@@ -730,6 +734,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     _TipoPlanilla.ListKey();
@@ -808,6 +813,7 @@ namespace WELVAVEX.ControlBusiness
                     TRegTipoPlanilla _TipoPlanilla1 = new TRegTipoPlanilla();
                     _TipoPlanilla1.Empresa = pParametros.Empresa;
                     _TipoPlanilla1.TipoPlanilla = pParametros.TipoPlanilla;
+                    _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
                     _TipoPlanilla.Cols.Empresa = pParametros.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pParametros.TipoPlanilla;
                     _TipoPlanilla.ListKey();

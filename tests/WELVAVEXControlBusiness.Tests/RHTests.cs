@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using WELVAVEX.AccesoTablas;
@@ -115,6 +116,21 @@ namespace WELVAVEX.ControlBusiness.Tests
 
             Assert.Equal(new[] { "2023/06 240000 8000 16", "2023/07 450000 15000 30" },
                 filas.ConvertAll(f => f.Periodo + " " + f.Monto.ToString("0") + " " + f.MontoDia.ToString("0") + " " + f.DiasLaborados.ToString("0")));
+        }
+
+        [Fact]
+        public void CalcularLiquidacion_ValoraVacacionesYCesantiaConElPromedioDiario()
+        {
+            const int EmpresaLiquida = 14802;
+            Escalar("Insert Into PL_Empleados (Empresa, Empleado, Estado, Moneda_Salario, fec_IniCesantia, DiasVac) Values (@p0, @p1, 'A', 0, '20210801', 10)", EmpresaLiquida, _Empleado);
+            Escalar("Insert Into Pl_LibroSalarios (Empresa, Empleado, Ano, Mes, Ingresos, DiasLaborados) Values (@p0, @p1, 2023, 6, 300000, 30), (@p0, @p1, 2023, 7, 600000, 30)", EmpresaLiquida, _Empleado);
+            // 729 days of service fall in the range 700-799: 20 days at the average of its last month.
+            Escalar("Insert Into PL_TablaLiquidacion (id, Tipo, Desde, Hasta, Valor, BasePromedioDias) Values (14802, 1, 700, 799, 20, 30)");
+
+            var fila = new TRH().CalcularLiquidacion(_Llave, EmpresaLiquida, _Empleado, new DateTime(2023, 7, 31), 1).Last();
+
+            Assert.Equal(200000m, fila.MontoVaca);
+            Assert.Equal(400000m, fila.MontoCesa);
         }
 
         [Fact]

@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Collections.Generic;
 using System.Data;
 using WELVAVEX.AccesoTablas;
@@ -181,15 +182,18 @@ namespace WELVAVEX.RH
         /// The months of the salary book (Pl_LibroSalarios) of the employee from the month of
         /// fec_IniCesantia to that of pFecha, oldest first: Monto what the month earned (for a salary
         /// in currency 1 its foreign amount at pTipoCambio), its days worked and MontoDia = Monto / 30,
-        /// the daily salary TEmpleado.ConsultarSalarioPorDia takes from the book. On failure ColsList
-        /// holds one row with the reason.
+        /// the daily salary TEmpleado.ConsultarSalarioPorDia takes from the book. Each row also carries
+        /// MontoVaca, the vacation balance (DiasVac) at the average daily salary, and MontoCesa, the days
+        /// (Valor) of the severance range (PL_TablaLiquidacion) whose Desde-Hasta holds the days of service
+        /// at the same average, taken over the last BasePromedioDias / 30 months of the range (all of
+        /// them when 0). On failure ColsList holds one row with the reason.
         /// </summary>
         public bool CalcularLiquidacion(int pEmpresa, int pEmpleado, DateTime pFecha, decimal pTipoCambio)
         {
             ColsList = new List<TRegCalculoLiquidacion>();
             try
             {
-                DataRow empleado = Empleado(pEmpresa, pEmpleado, "fec_IniCesantia", "Moneda_Salario");
+                DataRow empleado = Empleado(pEmpresa, pEmpleado, "fec_IniCesantia", "Moneda_Salario", "DiasVac");
                 if (empleado == null) return FalloLiquidacion("No se encontró el empleado " + pEmpleado);
                 DateTime inicio = empleado["fec_IniCesantia"] == DBNull.Value ? new DateTime(1900, 1, 1) : Convert.ToDateTime(empleado["fec_IniCesantia"]);
                 bool extranjera = Convert.ToInt32(empleado["Moneda_Salario"]) == 1;
@@ -214,6 +218,25 @@ namespace WELVAVEX.RH
                     TRegCalculoLiquidacion fila = new TRegCalculoLiquidacion { Ano = Convert.ToInt32(mes["Ano"]), Mes = Convert.ToInt32(mes["Mes"]), Monto = monto, MontoDia = Math.Round(monto / 30, 2), DiasLaborados = Convert.ToDecimal(mes["DiasLaborados"]) };
                     fila.Periodo = fila.Ano + "/" + fila.Mes.ToString("00");
                     ColsList.Add(fila);
+                }
+                int dias = (pFecha.Date - inicio.Date).Days;
+                TQuery rango = new TQuery(_Transaccion.Conexion);
+                rango.Selected(new TField("A", "Valor"));
+                rango.Selected(new TField("A", "BasePromedioDias"));
+                rango.From(new TFrom("PL_TablaLiquidacion", "A", true));
+                rango.Where(new TField("A", "Desde"), OperadoresFiltros._menor_o_igual_que_, new TValue(dias));
+                rango.Where(new TField("A", "Hasta"), OperadoresFiltros._igual_mayor_que_, new TValue(dias));
+                rango.OrdenBy("A", "Tipo", TipoOrden._Asc);
+                if (!rango.Open()) return FalloLiquidacion(rango.MSG_Error);
+                decimal valor = rango.Data.Rows.Count > 0 ? Convert.ToDecimal(rango.Data.Rows[0]["Valor"]) : 0;
+                int meses = rango.Data.Rows.Count > 0 ? (int)(Convert.ToDecimal(rango.Data.Rows[0]["BasePromedioDias"]) / 30) : 0;
+                List<TRegCalculoLiquidacion> promedio = meses > 0 ? ColsList.Skip(Math.Max(0, ColsList.Count - meses)).ToList() : ColsList;
+                decimal diario = Math.Round(promedio.Average(f => f.MontoDia), 2);
+                decimal vacaciones = empleado["DiasVac"] == DBNull.Value ? 0 : Convert.ToDecimal(empleado["DiasVac"]);
+                foreach (TRegCalculoLiquidacion fila in ColsList)
+                {
+                    fila.MontoVaca = Math.Round(vacaciones * diario, 2);
+                    fila.MontoCesa = Math.Round(valor * diario, 2);
                 }
                 return true;
             }

@@ -1,0 +1,118 @@
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Linq;
+using WELVAVEX.AccesoTablas;
+using Xunit;
+
+namespace WELVAVEX.ControlBusiness.Tests
+{
+    /// <summary>
+    /// The payroll processes of the façade (TPlanilla over WELVAVEX.Planillas.TPlanillas and their
+    /// procedures); companies 14900-14999. Each run makes a payroll type and an employee of its own.
+    /// </summary>
+    public class PlanillaProcesosTests : IClassFixture<Registro>
+    {
+        const int Empresa = 14900;
+        readonly string _Llave;
+
+        public PlanillaProcesosTests(Registro pRegistro)
+        {
+            _Llave = pRegistro.Llave;
+        }
+
+        static object Escalar(string pSql, params object[] pValores)
+        {
+            using (SqlConnection vConexion = new SqlConnection(Registro.Cadena))
+            {
+                vConexion.Open();
+                SqlCommand vComando = new SqlCommand(pSql, vConexion);
+                for (int i = 0; i < pValores.Length; i++)
+                    vComando.Parameters.AddWithValue("@p" + i, pValores[i]);
+                return vComando.ExecuteScalar();
+            }
+        }
+
+        /// <summary>A new fortnightly payroll type of the company (1 to 15 March 2024, run 7) and its number.</summary>
+        int TipoPlanilla(int pEmpresa)
+        {
+            Assert.Equal("", new TPlanilla().TipoPlanilla_Guardar(_Llave, new TRegTipoPlanilla { Empresa = pEmpresa, Descripcion = "Quincenal", Periodicidad = 3, Estado = "A",
+                Dias_periodo = 15, Porc_Adelanto = 40, FechaDesde = new DateTime(2024, 3, 1), FechaHasta = new DateTime(2024, 3, 15), Dias_Laborados = "LKMJV" }));
+            int vTipo = new TPlanilla().TipoPlanilla_Listar(_Llave, new TRegTipoPlanilla { Empresa = pEmpresa }).Max(t => t.TipoPlanilla);
+            Escalar("Update Pl_TipoPlanilla Set NumNomina = 7 Where Empresa = @p0 And TipoPlanilla = @p1", pEmpresa, vTipo);
+            return vTipo;
+        }
+
+        /// <summary>An active employee of the payroll type with a monthly salary, saved as the façade saves one.</summary>
+        int Empleado(int pEmpresa, int pTipoPlanilla, decimal pSalario)
+        {
+            string vNumero = new TPlanilla().Empleados_Guardar(_Llave, new TRegEmpleado { Empresa = pEmpresa, Nombre = "Ana", Apellido1 = "Mora", Apellido2 = "Solís",
+                Estado = "A", TipoPlanilla = pTipoPlanilla, SalarioBase = pSalario, Usuario_Modifica = "test" });
+            Assert.True(int.TryParse(vNumero, out int vEmpleado), vNumero);
+            return vEmpleado;
+        }
+
+        [Fact]
+        public void Planilla_GeneraCortaYCierra_ConElSalarioYLaCargaSocialDelEmpleado()
+        {
+            Escalar("Delete From PL_ParametrosPlanilla Where Empresa = @p0", Empresa);
+            Escalar("Insert Into PL_ParametrosPlanilla (Empresa, Ordinario, CCSS) Values (@p0, 1, 2)", Empresa);
+            Escalar("Delete From PL_Ingresos_Deducciones Where Empresa = @p0", Empresa);
+            Escalar("Insert Into PL_Ingresos_Deducciones (Empresa, Id, Tipo, Descripcion, IndMontoPorc, Valor, Prioridad) Values (@p0, 1, 'I', 'Salario', 0, 0, 1), (@p0, 2, 'D', 'CCSS', 1, 10.5, 2)", Empresa);
+            int vTipo = TipoPlanilla(Empresa);
+            int vEmpleado = Empleado(Empresa, vTipo, 600000);
+            TRegPlanilla vPlanilla = new TRegPlanilla { Empresa = Empresa, TipoPlanilla = vTipo, Periodicidad = 3, NumNomina = 7, DiasPeriodo = 15, HrsPeriodo = 120,
+                FechaDesde = new DateTime(2024, 3, 1), FechaHasta = new DateTime(2024, 3, 15), Usuario_ID = "test" };
+
+            Assert.Equal("", new TPlanilla().GenerarPlanilla(_Llave, vPlanilla));
+            Assert.Equal("", new TPlanilla().GenerarCortePlanilla(_Llave, vPlanilla));
+            Assert.Equal("", new TPlanilla().GenerarCierrePlanilla(_Llave, vPlanilla));
+
+            List<TRegDetalleSalario> vLineas = new TPlanilla().Consulta_DetalleSalario(Empresa, vEmpleado, vTipo, "7");
+            Assert.Equal(new[] { "Salario (15.00) 300000 0", "CCSS 0 31500" }, vLineas.Select(l => l.Nombre + " " + l.Ingreso.ToString("0") + " " + l.Deduccion.ToString("0")));
+            Assert.Equal(300000m, Convert.ToDecimal(Escalar("Select Ingresos From Pl_LibroSalarios Where Empresa = @p0 And Empleado = @p1 And Ano = 2024 And Mes = 3", Empresa, vEmpleado)));
+            Assert.Equal(new DateTime(2024, 3, 16), new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = Empresa, TipoPlanilla = vTipo }).FechaDesde);
+        }
+
+        [Fact]
+        public void Adelanto_TomaElPorcentajeDelTipoDePlanillaSobreElSalario()
+        {
+            int vTipo = TipoPlanilla(Empresa + 1);
+            int vEmpleado = Empleado(Empresa + 1, vTipo, 500000);
+
+            Assert.Equal("", new TPlanilla().GenerarAdelanto(_Llave, new TRegPlanilla { Empresa = Empresa + 1, TipoPlanilla = vTipo, NumNomina = 7, Usuario_ID = "test" }));
+
+            TRegSalarioAdelanto vAdelanto = new TPlanilla().SalarioAdelanto_Consulta(_Llave, Empresa + 1, vEmpleado, vTipo, 7);
+            Assert.Equal("P", vAdelanto.IndMontoPorc);
+            Assert.Equal(40m, vAdelanto.Valor);
+            Assert.Equal(500000m, vAdelanto.SalarioBase);
+        }
+
+        [Fact]
+        public void Aguinaldo_EsLaDozavaParteDeLosIngresosDelLibroEnElPeriodo()
+        {
+            int vTipo = TipoPlanilla(Empresa + 2);
+            int vEmpleado = Empleado(Empresa + 2, vTipo, 500000);
+            Escalar("Insert Into Pl_LibroSalarios (Empresa, Empleado, Ano, Mes, Ingresos) Values (@p0, @p1, 2023, 11, 999999), (@p0, @p1, 2023, 12, 600000), (@p0, @p1, 2024, 11, 600000)", Empresa + 2, vEmpleado);
+
+            Assert.Equal("", new TPlanilla().GenerarAguinaldo(_Llave, new TRegPlanilla { Empresa = Empresa + 2, TipoPlanilla = vTipo, NumNomina = 7, AnoIni = 2023, MesIni = 12, AnoFin = 2024, MesFin = 11, Usuario_ID = "test" }));
+
+            TRegAguinaldo vAguinaldo = new TPlanilla().Aguinaldo_Consulta(_Llave, Empresa + 2, vEmpleado, vTipo, 2024, 12);
+            Assert.Equal(1200000m, vAguinaldo.Acumulado);
+            Assert.Equal(100000m, vAguinaldo.Monto);
+        }
+
+        [Fact]
+        public void AplicarVacaciones_RebajaElSaldoYRegistraLasVacaciones()
+        {
+            int vTipo = TipoPlanilla(Empresa + 3);
+            int vEmpleado = Empleado(Empresa + 3, vTipo, 450000);
+            Escalar("Update PL_Empleados Set DiasVac = 12 Where Empresa = @p0 And Empleado = @p1", Empresa + 3, vEmpleado);
+
+            Assert.Equal("", new TPlanilla().Empleados_AplicarVacaciones(_Llave, Empresa + 3, vEmpleado, "Vacaciones", 15000, 0, 5, "VA", 5, "20240304", "20240308", 31, 1));
+
+            Assert.Equal(7m, Convert.ToDecimal(Escalar("Select DiasVac From PL_Empleados Where Empresa = @p0 And Empleado = @p1", Empresa + 3, vEmpleado)));
+            Assert.Equal(7m, Convert.ToDecimal(Escalar("Select CantPendiente From rh_vacaciones Where Empresa = @p0 And Empleado = @p1 And Numero = 31 And Desde = '20240304' And CantDias = 5", Empresa + 3, vEmpleado)));
+        }
+    }
+}
