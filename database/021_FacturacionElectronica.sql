@@ -124,6 +124,7 @@ CREATE TABLE Factura_Encabezado (
     Factura_Costo_Bonificacion float NULL,
     Factura_FP_Apartado float NULL,
     Factura_Cedi bit NULL,
+    Articulo_id varchar(255) NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -382,7 +383,9 @@ CREATE TABLE FE_Cola_Contingencia_Histo (
     Cola_MSG_ERROR varchar(max) NULL,
     Factura_FE_IdOrigen bigint NULL,
     Factura_Folio_Electronico varchar(50) NULL,
-    Factura_Clave_Numerica varchar(50) NULL
+    Factura_Clave_Numerica varchar(50) NULL,
+    Factura_Numero_Acceso varchar(200) NULL,
+    SubDoc_id int NULL
 )
 GO
 -- The usable credit of a return (TDevolucion.List_Devolucion_Nota, WCFFacturacion.Devolucion_List_Nota)
