@@ -190,7 +190,7 @@ CREATE TABLE Exp_Orden_Encabezado (
     Orden_Fec_Borrado datetime NULL,
     Orden_Fec_Terminada datetime NULL,
     Orden_Fec_Pospuesto datetime NULL,
-    Orden_Usuario_Registro datetime NULL,
+    Orden_Usuario_Registro varchar(50) NULL,
     Orden_Usuario_Borrado varchar(255) NULL,
     Orden_Usuario_Modificado varchar(255) NULL,
     Orden_Total float NULL,

@@ -825,14 +825,14 @@ BEGIN
     ORDER BY Hora
 END
 GO
--- Express orders of a call centre registered in the range, per receptionist.
+-- Express orders of a call centre registered in the range, per receptionist (the login that registered them).
 CREATE PROCEDURE dbo.Rep_Exp_Atencion_Recepcionista @Emp_Id int, @CC_Id int, @Fecha_Inicio datetime, @Fecha_Fin datetime AS
 BEGIN
     SET NOCOUNT ON;
-    SELECT O.Emp_Id, O.CC_Id, O.Orden_Usuario_Registro AS Usuario_Id, U.Usuario_Nombre, COUNT(*) AS Ordenes, SUM(O.Orden_Total) AS Total,
+    SELECT O.Emp_Id, O.CC_Id, O.Orden_Usuario_Registro AS Usuario_Registro, U.Usuario_Nombre, COUNT(*) AS Ordenes, SUM(O.Orden_Total) AS Total,
         AVG(CAST(DATEDIFF(second, O.Orden_Inicio_Registro, O.Orden_Fin_Registro) AS float)) / 60 AS Minutos_Registro
     FROM Exp_Orden_Encabezado O
-    LEFT JOIN Seg_Usuario U ON U.Usuario_Id = O.Orden_Usuario_Registro
+    LEFT JOIN Seg_Usuario U ON U.Usuario_Login = O.Orden_Usuario_Registro
     WHERE O.Emp_Id = @Emp_Id AND O.CC_Id = @CC_Id
       AND O.Orden_Inicio_Registro >= @Fecha_Inicio AND O.Orden_Inicio_Registro < DATEADD(day, 1, @Fecha_Fin)
     GROUP BY O.Emp_Id, O.CC_Id, O.Orden_Usuario_Registro, U.Usuario_Nombre

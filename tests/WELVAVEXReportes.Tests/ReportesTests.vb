@@ -152,6 +152,96 @@ Public Class ReportesTests
     End Sub
 
     <Fact>
+    Public Sub Ventas_por_sucursal_detallado_suman_facturas_y_tiquetes_del_dia()
+        Dim vSuc = NuevaSucursal()
+        Dim vDia = New Date(2029, 5, 3)
+        Insertar("Factura_Encabezado", "Emp_Id", 1, "TipoDoc_Id", 1, "Suc_Id", vSuc, "Caja_Id", 1, "Factura_Id", 1, "Factura_Fecha", vDia.AddHours(9),
+            "Factura_Impuesto", 13, "Factura_Total", 113)
+        Insertar("Ticket_Encabezado", "Emp_Id", 1, "TipoDoc_Id", 1, "Suc_Id", vSuc, "Caja_Id", 1, "Factura_Id", 2, "Factura_Fecha", vDia.AddHours(18),
+            "Factura_Impuesto", 0, "Factura_Total", 50)
+        Insertar("Ticket_Encabezado", "Emp_Id", 1, "TipoDoc_Id", 1, "Suc_Id", vSuc, "Caja_Id", 1, "Factura_Id", 3, "Factura_Fecha", vDia.AddDays(1),
+            "Factura_Impuesto", 0, "Factura_Total", 70)
+
+        Dim vReporte As New TRepFact_VentasXSucursalDetallado(New TParamRep With {.Empresa = 1, .Sucursales = CStr(vSuc),
+            .Fecha_Inicio = vDia, .Fecha_Fin = vDia})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables("Ventas").Rows.Cast(Of DataRow))
+        Assert.Equal(2, CInt(vFila("Documentos")))
+        Assert.Equal(163.0, CDbl(vFila("Total")))
+    End Sub
+
+    <Fact>
+    Public Sub Kardex_muestra_entradas_de_movimientos_aplicados_y_salidas_por_venta()
+        Dim vSuc = NuevaSucursal()
+        Dim vArt = "K" & vSuc
+        Dim vDia = New Date(2029, 6, 4)
+        Insertar("Articulo", "Emp_Id", 1, "Articulo_Id", vArt, "Articulo_Nombre", "Clavo")
+        Insertar("Tipo_Mov_Inventario", "Emp_Id", 1, "Tipo_Id", vSuc, "Tipo_Nombre", "Entrada " & vSuc, "Tipo_Suma_Inventario", True)
+        For Each vEstado In {"AP", "GU"}
+            Dim vMov = If(vEstado = "AP", 1, 2)
+            Insertar("Mov_Inventario_Encabezado", "Emp_Id", 1, "Suc_Id", vSuc, "Bodega_Id", 1, "Mov_Id", vMov, "Tipo_Id", vSuc,
+                "Mov_Tipo_Ajuste", 0, "Mov_Estado", vEstado, "Mov_Fecha", vDia.AddHours(8), "Mov_Fecha_Aplicado", vDia.AddHours(8))
+            Insertar("Mov_Inventario_Detalle", "Emp_Id", 1, "Suc_Id", vSuc, "Bodega_Id", 1, "Mov_Id", vMov, "Detalle_Id", 1,
+                "Articulo_Id", vArt, "Detalle_Cantidad", 10, "Detalle_Costo_Unitario", 2)
+        Next
+        Insertar("Ticket_Encabezado", "Emp_Id", 1, "TipoDoc_Id", 1, "Suc_Id", vSuc, "Caja_Id", 1, "Factura_Id", 1, "Factura_Fecha", vDia.AddHours(12))
+        Insertar("Ticket_Detalle", "Emp_Id", 1, "TipoDoc_Id", 1, "Suc_Id", vSuc, "Caja_Id", 1, "Factura_Id", 1, "Detalle_Id", 1,
+            "Articulo_Id", vArt, "Bodega_Id", 1, "Detalle_Cantidad", 3, "Detalle_Costo_Unitario", 2)
+
+        Dim vReporte As New TRepInv_Kardex(New TParamRep With {.Empresa = 1, .Sucursales = CStr(vSuc), .Bodegas = "1",
+            .TodosArticulos = True, .Fecha_Inicio = vDia, .Fecha_Fin = vDia})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        ' The movement only saved (GU) has not touched the stock yet.
+        Dim vFilas = vReporte.Datos.Tables("Kardex").Rows.Cast(Of DataRow).ToList()
+        Assert.Equal(2, vFilas.Count)
+        Assert.Equal({10.0, 0.0}, {CDbl(vFilas(0)("Entrada")), CDbl(vFilas(0)("Salida"))})
+        Assert.Equal({0.0, 3.0}, {CDbl(vFilas(1)("Entrada")), CDbl(vFilas(1)("Salida"))})
+    End Sub
+
+    <Fact>
+    Public Sub Cierres_por_cajero_y_retiros_que_ningun_deposito_lleva()
+        ' The till tables key branches as smallint: the seed's branch 1, on a day and closings of this run's own.
+        Dim vId = NuevoId()
+        Dim vDia = New Date(2100, 1, 1).AddDays(vId Mod 2000000)
+        For Each vCierre In {vId, vId + 1}
+            Insertar("Caja_Cierre", "Emp_id", 1, "Suc_id", 1, "Caja_id", 1, "Cierre_id", vCierre, "Usuario_Id", 1,
+                "Cierre_Fecha_Apertura", vDia.AddHours(6 + vCierre - vId), "Cierre_Estado", "C", "Cierre_Total", 100)
+            Insertar("Caja_Cierre_Retiro", "Emp_id", 1, "Suc_id", 1, "Caja_id", 1, "Cierre_id", vCierre, "Retiro_id", 1,
+                "Retiro_Fecha", vDia.AddHours(12 + vCierre - vId), "Retiro_Efectivo", 40)
+        Next
+        Insertar("Deposito_Detalle", "Emp_Id", 1, "Suc_Id", 1, "Deposito_Id", vId, "Detalle_Id", 1, "Caja_Id", 1, "Cierre_Id", vId, "Retiro_Id", 1)
+
+        Dim vParam As New TParamRep With {.Empresa = 1, .Sucursales = "1", .Fecha_Inicio = vDia, .Fecha_Fin = vDia}
+        Dim vCierres As New TRepFact_CierreXCajero(vParam)
+        Assert.True(vCierres.Generar(), vCierres.Msg_error)
+        Dim vFilas = vCierres.Datos.Tables("CIERRES").Rows.Cast(Of DataRow).ToList()
+        Assert.Equal(2, vFilas.Count)
+        Assert.All(vFilas, Sub(f) Assert.Equal(1, CInt(f("Agrupador_Id"))))
+
+        Dim vRetiros As New TRepDep_RetiroSinDeposito(vParam)
+        Assert.True(vRetiros.Generar())
+        Assert.Equal(vId + 1, CInt(Assert.Single(vRetiros.Datos.Tables("Rep_Depositos").Rows.Cast(Of DataRow))("Cierre_Id")))
+    End Sub
+
+    <Fact>
+    Public Sub Tiempos_de_express_por_hora_promedian_el_registro_de_las_ordenes()
+        Dim vCallCenter = NuevoId()
+        Dim vDia = New Date(2029, 8, 6)
+        For Each vMinutos In {4, 6}
+            Dim vInicio = vDia.AddHours(11).AddMinutes(vMinutos * 5)
+            Insertar("Exp_Orden_Encabezado", "Emp_Id", 1, "CC_Id", vCallCenter, "Orden_Id", vMinutos, "Orden_Inicio_Registro", vInicio,
+                "Orden_Fin_Registro", vInicio.AddMinutes(vMinutos), "Orden_Total", 25)
+        Next
+
+        Dim vReporte As New TRepExp_TiempoHora(New TParamRep With {.Empresa = 1, .CallCenter = vCallCenter, .Fecha_Inicio = vDia, .Fecha_Fin = vDia})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vHora = Assert.Single(vReporte.Datos.Tables("TiempoHora").Rows.Cast(Of DataRow))
+        Assert.Equal(11, CInt(vHora("Hora")))
+        Assert.Equal(2, CInt(vHora("Ordenes")))
+        Assert.Equal(5.0, CDbl(vHora("Minutos_Registro")))
+    End Sub
+
+    <Fact>
     Public Sub La_primera_impresion_es_el_original_y_las_siguientes_copias()
         Dim vBitacora As New TBitacoraEjecucion(Conexion())
         vBitacora.Col = New TRegBitacoraEjecucionReporte With {.Emp_Id = 1, .Suc_Id = 1, .Report_ID = 29,
