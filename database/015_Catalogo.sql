@@ -241,10 +241,6 @@ CREATE TABLE Articulo_X_Bodega (
     AxB_Fec_Ult_Entrada datetime NULL,
     AxB_Fec_Ult_Salida datetime NULL,
     AxB_Fec_Ult_Venta datetime NULL,
-    AxB_Fec_Ult_Compra varchar(255) NULL,
-    AxB_Fec_Ult_Entrada varchar(255) NULL,
-    AxB_Fec_Ult_Salida varchar(255) NULL,
-    AxB_Fec_Ult_Venta varchar(255) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id)
 )
 GO

@@ -17,11 +17,6 @@ CREATE TABLE Inv_Ajuste_Costo_Encabezado (
     Ajuste_Costo_Actual float NULL,
     Ajuste_Costo_Nuevo float NULL,
     Ajuste_Costo_Diferencia float NULL,
-    Emp_Id int NOT NULL, Suc_Id int NOT NULL, Ajuste_Id bigint NOT NULL, Consecutivo int IDENTITY(1,1) NOT NULL,
-    Ajuste_Tipo int NULL, Ajuste_Comentario varchar(500) NULL, Ajuste_Estado varchar(10) NULL,
-    Ajuste_Usuario_Crea int NULL, Ajuste_Fecha_Crea datetime NULL DEFAULT GETDATE(), Ajuste_Usuario_Aplica int NULL,
-    Ajuste_Fecha_Aplica datetime NULL DEFAULT GETDATE(),
-    Ajuste_Costo_Actual float NULL, Ajuste_Costo_Nuevo float NULL, Ajuste_Costo_Diferencia float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Ajuste_Id)
 )
 GO

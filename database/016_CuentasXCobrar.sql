@@ -261,7 +261,6 @@ CREATE TABLE cxc_Clientes (
 )
 GO
 CREATE TABLE CxC_Facturas (
-    -- Late fee calculated on the document and the part of it paid (TCXCRecibo.ListFacturas, CXC_Mora_Pago).
     Mora_Calculada float NOT NULL DEFAULT 0,
     Mora_Pagada float NOT NULL DEFAULT 0,
     Saldo float NULL,
@@ -517,7 +516,6 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     AxC_URL varchar(255) NULL,
     AxC_URL_Paquetes varchar(255) NULL,
     AxC_Usuario varchar(255) NULL
-    AxC_Terminal int NULL
 )
 GO
 

@@ -344,8 +344,7 @@ CREATE TABLE Caja_Cierre (
     Factura_Servicio_Exento varchar(200) NULL,
     Factura_Servicio_Gravado varchar(200) NULL,
     Factura_Total float NULL,
-    ListaP_Id int NULL
-    Cierre_Recibo_CxC float NOT NULL DEFAULT 0,
+    ListaP_Id int NULL,
     PRIMARY KEY (Emp_id, Suc_id, Caja_id, Cierre_id)
 )
 GO
@@ -846,13 +845,6 @@ GO
 
 
 
--- TFacturaLinea.12.vb:114 (first seen in 013)
-CREATE TABLE Descuento_Venta_Cliente (
-    Cliente_Id int NULL,
-    Emp_Id smallint NULL,
-    Descuento_Id int NULL
-)
-GO
 
 
 -- TFacturaLinea.12.vb:167
@@ -1368,8 +1360,7 @@ CREATE TABLE Factura_Detalle_Observacion (
     Factura_Id int NULL,
     Observ_Id int NULL,
     FacObs_Valor float NULL,
-    FacObs_Fec_Actualizacion datetime NULL,
-    FacObs_Nombre varchar(255) NULL
+    FacObs_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -1561,7 +1552,6 @@ CREATE TABLE Impuesto_Exento_Cliente (
     Cliente_id int NULL,
     Consecutivo int NULL,
     Impuesto_Fec_Actualizacion datetime NULL
-    Cliente_id int NULL
 )
 GO
 
@@ -1667,7 +1657,6 @@ CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
     Cadena_Id int NULL,
     Laboratorio_Descuento_Venta_Cadena_Id int NULL,
     Laboratorio_Fec_Actualizacion datetime NULL
-    Cliente_Id int NULL
 )
 GO
 
@@ -1688,16 +1677,6 @@ CREATE TABLE Marca_Comercial (
     Marca_Permiso_DGI varchar(255) NULL,
     Marca_Razon_Social varchar(255) NULL,
     Marca_Telefono varchar(255) NULL
-    Marca_Nombre varchar(200) NULL,
-    Marca_Razon_Social varchar(200) NULL,
-    Marca_Identificacion varchar(200) NULL,
-    Marca_Direccion varchar(200) NULL,
-    Marca_Telefono varchar(200) NULL,
-    Marca_Email varchar(200) NULL,
-    Marca_Fec_Actualizacion datetime NULL,
-    Marca_Permiso_DGI varchar(200) NULL,
-    Marca_Logo_Path varchar(200) NULL,
-    Marca_Logo_Pie_Path varchar(200) NULL
 )
 GO
 
@@ -1944,7 +1923,6 @@ CREATE TABLE Promocion_Volumen_Cliente (
     Cliente_Id int NULL,
     Consecutivo int NULL,
     Promocion_Fec_Actualizacion datetime NULL
-    Cliente_Id int NULL
 )
 GO
 
@@ -2042,24 +2020,7 @@ CREATE TABLE PV_Bonificacion_Detalle (
 GO
 
 
--- TFactura.29.vb:120 (first seen in 013)
-CREATE TABLE PV_Lista_Precios_Clientes (
-    Emp_Id smallint NULL,
-    ListaP_Id int NULL,
-    Cliente_Id int NULL
-)
-GO
 
--- TFacturaLinea.2.vb:375 (first seen in 012)
-CREATE TABLE Pv_Prefactura_Web (
-    Emp_Id smallint NULL,
-    Suc_Id smallint NULL,
-    Usuario_Id int NULL,
-    Cliente_Id int NULL,
-    Fecha_Actualizacion datetime NULL,
-    Articulo_Id varchar(255) NULL
-)
-GO
 
 -- TBarra_Opcion.vb:288
 CREATE TABLE PV_Preventa_Barra_Opcion (
@@ -2274,8 +2235,6 @@ CREATE TABLE PV_Preventa_Detalle_Serie (
     SI_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
     Impuesto_Nombre varchar(200) NULL
-    Detalle_Devuelto bit NULL,
-    Detalle_Fecha_Dev datetime NULL
 )
 GO
 
@@ -2781,7 +2740,6 @@ CREATE TABLE Ticket_Detalle_Laboratorio_Descuento (
     Impuesto_Monto float NULL,
     Impuesto_Porc_Original float NULL,
     Impuesto_Porc_Exoneracion float NULL
-    Cliente_Id int NULL
 )
 GO
 

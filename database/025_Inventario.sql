@@ -2275,17 +2275,6 @@ CREATE TABLE Tipo_Presentacion (
     Emp_id int NULL
 )
 GO
--- Unidad: first read at TOrdenExterior.6.vb.
-CREATE TABLE Unidad (
-    Emp_Id int NULL,
-    Unidad_Id int NULL,
-    Unidad_Nombre varchar(200) NULL,
-    Unidad_Tipo varchar(200) NULL,
-    Unidad_Default bit NULL,
-    Unidad_Simbolo varchar(200) NULL,
-    Unidad_Fec_Actualizacion datetime NULL
-)
-GO
 -- Procedures of 025. Stock lives in Articulo_X_Bodega (AxB_Existencia), costs in Articulo_x_Sucursal;
 -- every stock change of a document is kept in INV_Cola_Existencias_Histo (the movement rows: the
 -- article's purchases read them by Documento_Tipo), and goods on order in Inv_Cola_Transito (a signed
