@@ -50,9 +50,6 @@ Namespace Global.System.Data.OleDb
             Return tabla
         End Function
 
-        Public Sub Close()
-        End Sub
-
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
