@@ -20,8 +20,10 @@ INSERT INTO Zona (Emp_Id, Zona_Id, Zona_Nombre) VALUES (1, 1, 'Zona 1')
 GO
 INSERT INTO Tipo_Sucursal (Emp_Id, TipoSucursal_Id, TipoSucursal_Nombre) VALUES (1, 1, 'Tienda')
 GO
-INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
-VALUES (1, 1, 'Sucursal 1', 1, 1, 1, 1, 1, 1, 1, 0)
+-- The branch has an address: the dashboard consolidation reads (020 TDashboardFacturacion) take
+-- each branch's texts as strings.
+INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_Direccion, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
+VALUES (1, 1, 'Sucursal 1', 'Direccion 1', 1, 1, 1, 1, 1, 1, 1, 0)
 GO
 INSERT INTO Seg_Rol (Rol_Id, Rol_Nombre, Rol_Padre, Rol_Nivel, Rol_Porc_Cambio_Precio, Rol_Ver_Todas_Sucursal_Rep, Usuario_Id_Crea, Usuario_Id_Actualiza, Rol_Fec_Creacion, Rol_Fec_Actualizacion)
 VALUES (1, 'Administrador', 0, 0, 0, 1, 1, 1, '2024-01-01', '2024-01-01')
