@@ -238,7 +238,7 @@ static class BodyParser
                 bool starts = tok.Text.ToLowerInvariant() switch
                 {
                     "select" => !prev.IsAny("union", "all", "except", "intersect") && !prev.IsSym("(") && !(first.Is("insert") && !values) && !first.IsAny("with", "create", "alter", "declare"),
-                    "insert" or "update" or "delete" => !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(","),
+                    "insert" or "update" or "delete" => first.Is("set") || !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(","),
                     "exec" or "execute" => !first.Is("insert"),
                     "set" => Peek(t, i + 1).Text?.StartsWith('@') == true && !first.Is("update") || SetOption(Peek(t, i + 1).Text),
                     "with" => Peek(t, i + 1).Kind == K.Word && !Peek(t, i + 1).Text.StartsWith('@') && (Peek(t, i + 2).Is("as") || Peek(t, i + 2).IsSym("(")) && !prev.IsSym(")"),
@@ -557,9 +557,12 @@ sealed partial class Session
             // the result columns, from the query itself with NULL arguments
             var columns = new List<string>();
             string probe = r.Parameters.Aggregate(select, (s, p) => System.Text.RegularExpressions.Regex.Replace(s, @"\bv_" + System.Text.RegularExpressions.Regex.Escape(p.Name[1..]) + @"\b", $"CAST(NULL AS {PgType(p.Type)})", System.Text.RegularExpressions.RegexOptions.IgnoreCase));
-            using (var command = new NpgsqlCommand($"SELECT * FROM ({probe}) q LIMIT 0", pg))
-            using (var reader = command.ExecuteReader(System.Data.CommandBehavior.SchemaOnly))
-                foreach (var c in reader.GetColumnSchema()) columns.Add("\"" + c.ColumnName + "\" " + c.DataTypeName);
+            // the result columns and their types, as PostgreSQL names them, from a view of the query
+            using (var view = new NpgsqlCommand($"CREATE TEMP VIEW sqlstandin_probe AS SELECT * FROM ({probe}) q", pg)) view.ExecuteNonQuery();
+            using (var command = new NpgsqlCommand("SELECT attname, format_type(atttypid, atttypmod) FROM pg_attribute WHERE attrelid = 'sqlstandin_probe'::regclass AND attnum > 0 ORDER BY attnum", pg))
+            using (var reader = command.ExecuteReader())
+                while (reader.Read()) columns.Add("\"" + reader.GetString(0) + "\" " + reader.GetString(1));
+            using (var drop = new NpgsqlCommand("DROP VIEW sqlstandin_probe", pg)) drop.ExecuteNonQuery();
             sql = $"CREATE OR REPLACE FUNCTION {r.Name}({parameters}) RETURNS TABLE ({string.Join(", ", columns)}) LANGUAGE sql STABLE AS $fn$ SELECT * FROM ({select}) q $fn$";
         }
         else

@@ -185,7 +185,7 @@ static class Translator
         if (tok.Is("select"))
             return !prev.IsAny("union", "all", "except", "intersect", "as") && !prev.IsSym("(") && !first.IsAny("create", "alter", "with", "declare")
                 && !(first.Is("insert") && !current.Any(x => x.Is("values")));
-        if (tok.IsAny("insert", "update", "delete")) return !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(",");
+        if (tok.IsAny("insert", "update", "delete")) return first.Is("set") || !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(",");
         if (tok.IsAny("exec", "execute")) return !first.Is("insert");
         if (tok.Is("set")) return SetOptions.Contains(next.Text ?? "");
         if (tok.Is("drop")) return !first.Is("alter");
@@ -306,6 +306,7 @@ static class Translator
                     if (t[j].IsSym(".") && t[j - 1].Kind is K.Word or K.Quoted && j + 1 < t.Count && t[j + 1].Kind is K.Word or K.Quoted) Remove(t, j - 1, j);
         }
         int firstWord = Next(t, -1);
+        if (firstWord >= 0 && t[firstWord].Is("delete")) DeleteFrom(t, firstWord);
         if (firstWord >= 0 && t[firstWord].Is("insert") && !NextTok(t, firstWord).Is("into")) t.Insert(firstWord + 1, Raw(" INTO"));
         if (firstWord >= 0 && t[firstWord].Is("delete") && !NextTok(t, firstWord).Is("from")) t.Insert(firstWord + 1, Raw(" FROM"));
         if (firstWord >= 0 && t[firstWord].IsAny("create", "alter")) Ddl(t);
@@ -313,6 +314,29 @@ static class Translator
     }
 
     static void Remove(List<Tok> t, int from, int to) => t.RemoveRange(from, to - from + 1);
+
+    // DELETE [FROM] X FROM T A JOIN ... WHERE ...: the rows of X's table that the joined query gives
+    static void DeleteFrom(List<Tok> t, int delete)
+    {
+        int k = Next(t, delete);
+        if (k < 0) return;
+        if (t[k].Is("from")) k = Next(t, k);
+        int end = k;
+        while (NextTok(t, end).IsSym(".")) end = Next(t, Next(t, end));
+        int from = Next(t, end);
+        if (k < 0 || from < 0 || !t[from].Is("from")) return;
+        string target = Text(t, k, end + 1), table = target;
+        for (int i = from + 1; i < t.Count; i++)
+        {
+            if (!(t[i].Kind is K.Word or K.Quoted) || !string.Equals(t[i].Text, target, StringComparison.OrdinalIgnoreCase)) continue;
+            int p = Prev(t, i);
+            if (p >= 0 && t[p].Is("as")) p = Prev(t, p);
+            if (p >= 0 && t[p].Kind is K.Word or K.Quoted && !t[p].IsAny("from", "join", "on", "and", "or", "where")) { table = t[p].Text; break; }
+        }
+        string rest = Text(t, from + 1);
+        t.RemoveRange(delete, t.Count - delete);
+        t.Add(Raw($"DELETE FROM {table} WHERE ctid IN (SELECT {target}.ctid FROM {rest})"));
+    }
 
     static string Convert(string type, string expression, string style)
     {

@@ -288,6 +288,11 @@ namespace SqlServerStub.Tests
                 var copied = Select(connection, "SELECT Nombre FROM Stub_Copia ORDER BY Nombre");
                 Assert.Equal(new object[] { "a", "c" }, new[] { copied.Rows[0][0], copied.Rows[1][0] });
                 Assert.Equal(0m, Select(connection, "SELECT dbo.Stub_Total(0) - 30 AS Resto").Rows[0][0]);
+                Run(connection, "CREATE FUNCTION dbo.Stub_Nombres(@Activo bit) RETURNS TABLE AS RETURN (SELECT Nombre FROM Stub_Func WHERE Activo = @Activo)\r\nGO");
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Quitar @Lista varchar(100) AS\r\nSET NOCOUNT ON\r\nDELETE C FROM Stub_Copia C INNER JOIN dbo.Stub_Nombres(1) N ON N.Nombre = C.Nombre\r\nGO");
+                Run(connection, "EXEC dbo.Stub_Quitar ''");
+                Assert.Equal("c", Select(connection, "SELECT Nombre FROM Stub_Copia").Rows[0][0]);
+                Assert.Equal(1, Select(connection, "SELECT COUNT(*) FROM Stub_Copia").Rows[0][0]);
             }
         }
 }
