@@ -18,3 +18,23 @@ CREATE FUNCTION dbo.ufn_EsquemaEmail(@Email_Tipo int) RETURNS TABLE AS RETURN (
     FROM EsquemaEmail WHERE Email_Tipo = @Email_Tipo
 )
 GO
+
+
+-- TSocioFrecuenteFavoritos.vb:119
+CREATE TABLE Socio_Frecuente_Favorito (
+    Emp_Id int NULL,
+    Socio_Id int NULL,
+    Servicio_Id int NULL,
+    Favorito_Referencia varchar(255) NULL,
+    Favorito_Mes int NULL,
+    Favorito_Dia int NULL,
+    Favorito_Fec_Actualizacion datetime NULL
+)
+GO
+
+-- TUbicacion_PL.vb:302
+CREATE TABLE Ubicacion (
+    Ubicacion_Id int NULL,
+    Ubicacion_Nombre varchar(255) NULL
+)
+GO

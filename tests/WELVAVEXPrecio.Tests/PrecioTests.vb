@@ -130,4 +130,88 @@ Public Class PrecioTests
         Assert.Equal(0, CInt(Escalar("Select Count(*) From Precio_Politica Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vPrimera.Col.Politica_Id)))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From Precio_Politica_X_Sucursal Where Emp_Id = @p0 And Politica_Id = @p1", vEmpresa, vSegunda.Col.Politica_Id)))
     End Sub
+
+    ' The names of the company's policies as Listar gives them, in their order.
+    Private Shared Function Nombres(pPolitica As TPrecioPolitica, pEmpresa As Integer, pSucursal As Integer) As String
+        Dim vLista = pPolitica.Listar(pEmpresa, 0, pSucursal)
+        Assert.True(vLista IsNot Nothing, pPolitica.MSG_Error)
+        Return String.Join(",", vLista.Tables("Tabla").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Politica_Nombre"))))
+    End Function
+
+    <Fact>
+    Public Sub Politica_SeListaYSeRecorreEnSuOrden()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vIds As New List(Of Integer)
+        For Each vNombre In {"A", "B", "C"}
+            Dim vNueva = Politica(vEmpresa, vNombre)
+            Assert.True(vNueva.Insert(), vNueva.MSG_Error)
+            vIds.Add(vNueva.Col.Politica_Id)
+            Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, @p2)", vEmpresa, vNueva.Col.Politica_Id, If(vNombre = "B", 2, 1))
+        Next
+        Dim vPolitica As New TPrecioPolitica(Conexion())
+        Assert.Equal("A,B,C", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("A,C", Nombres(vPolitica, vEmpresa, 1))
+
+        Assert.Equal("", vPolitica.Siguiente(vEmpresa, 0, 0, vIds(0)))
+        Assert.Equal("B,A,C", Nombres(vPolitica, vEmpresa, 0))
+        ' Within branch 1, C's previous policy is A.
+        Assert.Equal("", vPolitica.Anterior(vEmpresa, 0, 1, vIds(2)))
+        Assert.Equal("B,C,A", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Ultimo(vEmpresa, vIds(1)))
+        Assert.Equal("C,A,B", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Primero(vEmpresa, vIds(1)))
+        Assert.Equal("B,C,A", Nombres(vPolitica, vEmpresa, 0))
+        Assert.Equal("", vPolitica.Posicion(vEmpresa, vIds(0), 2))
+        Assert.Equal("B,A,C", Nombres(vPolitica, vEmpresa, 0))
+
+        Escalar("Update Precio_Politica Set Politica_Orden = Politica_Orden * 10 Where Emp_Id = @p0", vEmpresa)
+        Assert.Equal("", vPolitica.Reordena_Politica(vEmpresa))
+        Assert.Equal("1,2,3", String.Join(",", vPolitica.Listar(vEmpresa, 0, 0).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Politica_Orden")))))
+    End Sub
+
+    <Fact>
+    Public Sub PrecioCalculado_SeListaYAlAutorizarseQuedaVigente()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "C" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Cafe 1kg')", vEmpresa, vArticulo)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 1000).Insert())
+
+        Dim vPrecio As New TPrecioArticuloXSucursal(Conexion())
+        Dim vFila = vPrecio.Listar(vEmpresa, 1, 0, 0, "P", 1).Tables("Tabla").Rows.Cast(Of DataRow)().Single()
+        Assert.Equal(1000D, CDec(vFila("Precio_Calculado")))
+        Assert.Equal(900D, CDec(vFila("Precio_Actual")))
+        Assert.Equal("", New TPrecioArticuloXSucursal(Conexion()).Estado(vEmpresa, 1, vArticulo, 1, "V"))
+
+        Assert.True(New TPrecioArticuloXSucursal(Conexion()).Autorizar(vEmpresa, 1, vArticulo))
+        Dim vVigente = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vVigente.ListKey(), vVigente.MSG_Error)
+        Assert.Equal(1000D, vVigente.Col.PAxS_Precio1_Actual)
+        Assert.Equal("A", vVigente.Col.PAxS_Estado)
+        Assert.Equal(900D, CDec(Escalar("Select PAxS_Precio1_Anterior From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
+        Assert.Equal("V", CStr(Escalar("Select PAxS_Precio1_Estado From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
+    End Sub
+
+    ' The policy raises the origin price in force by its percentage (12.5) into the destination level and rounds it
+    ' up to a multiple of 5: 900 gives 1012.5, then 1015.
+    <Fact>
+    Public Sub PoliticaCalculo_PoneElPrecioDestinoRedondeado()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "K" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Arroz 1kg')", vEmpresa, vArticulo)
+        Escalar("Insert Into Tipo_Redondeo (Emp_Id, Tipo_Redondeo_id, Tipo_Redondeo_Nombre, Tipo_Redondeo_Escala_Inicial, Tipo_Redondeo_Escala_Final, Tipo_Redondeo_Tipo) Values (@p0, 1, 'A 5', 0, 5, 'A')", vEmpresa)
+        Assert.Equal(1015D, New TTipoRedondeo(Conexion()).Comprobar(vEmpresa, 1, 1012.5D))
+        Dim vPolitica = Politica(vEmpresa, "Margen")
+        vPolitica.Col.Tipo_Redondeo_Id = 1
+        Assert.True(vPolitica.Insert(), vPolitica.MSG_Error)
+        Escalar("Insert Into Precio_Politica_X_Sucursal (Emp_Id, Politica_Id, Suc_Id) Values (@p0, @p1, 1)", vEmpresa, vPolitica.Col.Politica_Id)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 0).Insert())
+        Assert.True(Precio(vEmpresa, 2, vArticulo, 0).Insert())
+
+        Assert.Equal("", New TPrecioPolitica(Conexion()).Calculo(vEmpresa, 0, vPolitica.Col.Politica_Id))
+        Dim vCalculado = Precio(vEmpresa, 1, vArticulo, 0)
+        Assert.True(vCalculado.ListKey(), vCalculado.MSG_Error)
+        Assert.Equal(1015D, vCalculado.Col.PAxS_Precio2)
+        Assert.Equal("P", vCalculado.Col.PAxS_Estado)
+        Assert.Equal(0D, CDec(Escalar("Select PAxS_Precio2 From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 2", vEmpresa)))
+    End Sub
 End Class
