@@ -29,12 +29,11 @@ connection="$(stubs/SqlServer/start.sh | tail -1)"
 env -u WELVAVEX_BUILD dotnet build 007_ServiciosWCF/src/ServiciosWCF.vbproj -nologo -v q
 
 # Every system name TTransaction is given that My.Settings does not hold is read from
-# HKLM\Software\CyvoDor\Config\<name> (Conexion, Tipo): the names are GalvoVel's members.
+# HKLM\Software\CyvoDor\Config\<name> (Conexion, Tipo): the names are GalvoVel's members. Under
+# fastcgi My.Settings comes empty (the reports' LDOPERACION went to the registry), so every name gets one.
 export MONO_REGISTRY_PATH="$state/registry"
-settings=" LDOPERACION LDGENERAL LDFAS LDFASCATALOGO LDECOMMERCE LDLEALTAD LDDASHBOARD LDFACTURAELECTRONICA LDCHATBOT "
 value="$(printf '%s' "$connection" | sed 's/&/\&amp;/g; s/</\&lt;/g')"
 for name in $(sed -n '/^Public Enum GalvoVel/,/^End Enum/s/^ *\([A-Za-z_0-9]*\) = [0-9]*.*/\1/p' 010_WELVAVEXAccesoDatos/src/TTransaction.vb); do
-  case "$settings" in *" $name "*) continue ;; esac
   key="$MONO_REGISTRY_PATH/LocalMachine/software/cyvodor/config/$(echo "$name" | tr 'A-Z' 'a-z')"
   mkdir -p "$key"
   printf '<values><value name="Conexion" type="string">%s</value><value name="Tipo" type="string">MSSQL</value></values>\n' "$value" >"$key/values.xml"
