@@ -1,6 +1,7 @@
 -- Tables of the Inventario services (007 WCFInventario/WCFInventarioAux/WCFHandheld over 015 TInventario)
 -- that no other script creates. SQL Server script; one statement per batch.
 -- Inv_Ajuste_Costo_*: cost adjustments (025 TAjusteCosto); the next Ajuste_Id is the max of header and history.
+-- The insert names neither Consecutivo nor the dates, which Record_Load reads back.
 CREATE TABLE Inv_Ajuste_Costo_Encabezado (
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,

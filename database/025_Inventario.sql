@@ -233,7 +233,7 @@ CREATE TABLE Boleta_CEDI_Detalle (
     Detalle_Costo_Neto float NULL,
     Detalle_Costo_Neto_Dolar float NULL,
     Detalle_Tipo_Cambio money NULL,
-    Detalle_Cantidad_Recibida money NULL
+    Detalle_Cantidad_Recibida float NULL
 )
 GO
 -- Boleta_CEDI_Detalle_Hist: first read at TBoletaCedi.vb.
@@ -250,8 +250,10 @@ CREATE TABLE Boleta_CEDI_Detalle_Hist (
     Detalle_Descuento float NULL,
     Detalle_Impuesto float NULL,
     Detalle_Costo_Neto float NULL,
-    Detalle_Cantidad_Recibida money NULL,
-    Detalle_Cantidad float NULL
+    Detalle_Cantidad_Recibida float NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Costo_Neto_Dolar float NULL,
+    Detalle_Tipo_Cambio money NULL
 )
 GO
 -- Boleta_Cedi_Detalle_Lote: first read at TBoletaCedi.vb.
@@ -303,7 +305,10 @@ CREATE TABLE Boleta_CEDI_Encabezado_Hist (
     Boleta_Costo_Neto float NULL,
     Boleta_Estado varchar(200) NULL,
     Prov_distribuye bit NULL,
-    Boleta_Cedi_Observacion varchar(200) NULL
+    Boleta_Cedi_Observacion varchar(200) NULL,
+    Consecutivo int NULL,
+    Boleta_Fecha_Recibe_Prov datetime NULL,
+    Boleta_Costo_Neto_Dolar float NULL
 )
 GO
 -- Boleta_Exterior_Detalle: first read at TBoletaExterior.7.vb.
@@ -439,7 +444,9 @@ CREATE TABLE Boleta_Exterior_Encabezado_Hist (
     Boleta_Usuario_Aplica int NULL,
     Boleta_Fecha_Anula datetime NULL,
     Boleta_Usuario_Anula int NULL,
-    Boleta_Subtotal_Dolar float NULL
+    Boleta_Subtotal_Dolar float NULL,
+    Orden_Id int NULL,
+    Prov_id int NULL
 )
 GO
 -- Boleta_Local_Detalle: first read at TBoletaLocal.14.vb.
@@ -1247,19 +1254,19 @@ CREATE TABLE INV_Ajuste_Costo_Detalle_Hist (
     Emp_id int NULL,
     Suc_id int NULL,
     Suc_Id_Detalle int NULL,
-    Ajuste_Id int NULL,
+    Ajuste_Id bigint NULL,
     Detalle_Id int NULL,
     Articulo_Id varchar(50) NULL,
     Articulo_Existencia float NULL,
     Detalle_Costo_Actual float NULL,
     Detalle_Costo_Nuevo float NULL,
     Detalle_Diferencia_Costo float NULL,
-    Detalle_Codigo_Hijo varchar(200) NULL,
-    Detalle_Codigo_Padre varchar(200) NULL,
-    Detalle_Hijo_Hereda_Precio float NULL,
-    Detalle_Considera_Existencia float NULL,
+    Detalle_Codigo_Hijo varchar(50) NULL,
+    Detalle_Codigo_Padre varchar(50) NULL,
+    Detalle_Hijo_Hereda_Precio bit NULL,
+    Detalle_Considera_Existencia bit NULL,
     Detalle_Factor_Unitario int NULL,
-    Detalle_Modifica_Precio float NULL
+    Detalle_Modifica_Precio bit NULL
 )
 GO
 -- inv_cola_existencias_histo: first read at TAXBXS.vb.
@@ -1759,7 +1766,7 @@ CREATE TABLE Inv_Nota_Credito_Detalle (
     Nota_Id int NULL,
     Detalle_Costo_Nuevo float NULL,
     Detalle_Valor_Disminuir float NULL,
-    Detalle_Modifica_Precio float NULL,
+    Detalle_Modifica_Precio bit NULL,
     Articulo_Id varchar(50) NULL,
     Detalle_Id int NULL,
     Detalle_Existencia float NULL,
@@ -2185,9 +2192,9 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Transito bit NULL,
     Detalle_Fecha datetime NULL,
     Detalle_Sugerido float NULL,
-    Detalle_Despachado varchar(200) NULL,
-    Detalle_Despachado_Consig varchar(200) NULL,
-    Detalle_Despachado_Firme varchar(200) NULL,
+    Detalle_Despachado float NULL,
+    Detalle_Despachado_Consig float NULL,
+    Detalle_Despachado_Firme float NULL,
     Detalle_Precio_Unitario money NULL,
     Detalle_Costo_Bruto float NULL,
     Detalle_Descuento float NULL,
@@ -2198,7 +2205,7 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Sugerido_Diferencia float NULL,
     Detalle_Existencia float NULL,
     Detalle_PromedioVentaDiaria float NULL,
-    Detalle_Rotacion_EnDias varchar(200) NULL,
+    Detalle_Rotacion_EnDias bit NULL,
     Detalle_Minimo_Existencia float NULL,
     Detalle_Maximo_Existencia float NULL,
     Detalle_Cantidad_Minima float NULL,
@@ -2207,7 +2214,7 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Comprometido float NULL,
     Detalle_Demanda float NULL,
     Detalle_Pedido_Esp float NULL,
-    AxC_Rotacion_Dias varchar(200) NULL,
+    AxC_Rotacion_Dias bit NULL,
     AxC_Rotacion_Maximo float NULL,
     Cedi_Id int NULL
 )
@@ -2267,4 +2274,723 @@ CREATE TABLE Tipo_Presentacion (
     Tipo_Presentacion_Nombre varchar(200) NULL,
     Emp_id int NULL
 )
+GO
+-- Procedures of 025. Stock lives in Articulo_X_Bodega (AxB_Existencia), costs in Articulo_x_Sucursal;
+-- every stock change of a document is kept in INV_Cola_Existencias_Histo (the movement rows: the
+-- article's purchases read them by Documento_Tipo), and goods on order in Inv_Cola_Transito (a signed
+-- quantity per article, warehouse and document: the transit of an article is their sum).
+-- Inv_Orden_Local_Aplicar: applies a local purchase order (TOrdenLocal.Aplicar): the order's lines go
+-- into transit for its warehouse and the order is marked AP by the applying user.
+CREATE PROCEDURE dbo.Inv_Orden_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado IN ('AP', 'AN', 'RE')
+        RETURN;
+    UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), SUM(ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)), 'LOC', @Orden_Id, 'E'
+    FROM Orden_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    GROUP BY Articulo_Id
+    UPDATE Orden_Local_Encabezado SET Orden_Estado = 'AP', Orden_Fecha_Aplica = GETDATE(), Orden_Usuario_Aplica = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Orden_Local_Anular: annuls a local order (TOrdenLocal.Anular): what an applied order still has in
+-- transit (ordered less received) leaves the transit, and the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Local_Anular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado = 'AN'
+        RETURN;
+    IF @Estado = 'AP'
+    BEGIN
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -SUM(ISNULL(Detalle_Cantidad_Transito, 0)), 'LOC', @Orden_Id, 'S'
+        FROM Orden_Local_Detalle
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Detalle_Cantidad_Transito, 0) > 0
+        GROUP BY Articulo_Id
+        UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = 0
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    END
+    UPDATE Orden_Local_Encabezado SET Orden_Estado = 'AN', Orden_Fecha_Anula = GETDATE(), Orden_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Boleta_Local_Aplicar: applies a local goods receipt (TBoletaLocal.Aplicar). Each article's
+-- received quantity (entered plus bonus) enters the warehouse's stock; the branch cost becomes the
+-- weighted average of the stock held and the receipt's net cost, and the last cost the receipt's;
+-- the movement rows are written (LOC); the order's lines count what was received and, unless the
+-- transit is kept, the received quantity leaves the transit; an order received in full becomes RE.
+-- The receipt goes to the history tables as AP, where applied receipts are read.
+CREATE PROCEDURE dbo.Inv_Boleta_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id bigint, @Orden_Id bigint,
+    @Prov_Id int, @Agencia_Id int, @Usuario_Id int, @Mantener_Transito bit = 0 AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+                   AND Boleta_Id = @Boleta_Id AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN', 'PD'))
+        RETURN;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_Local_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_Local_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0), AxS_Costo_Actual),
+        AxS_Ultimo_Costo = (SELECT MAX(D.Detalle_Costo_Neto) FROM Boleta_Local_Detalle D
+                            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                              AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id),
+        AxS_Ultimo_Costo_Dolar = (SELECT MAX(D.Detalle_Costo_Neto_Dolar) FROM Boleta_Local_Detalle D
+                            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                              AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET
+        AxB_Cant_Ult_Compra = (SELECT SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Local_Detalle D
+                               WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+                                 AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Ult_Compra = GETDATE(), AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + ISNULL(AxB_Cant_Ult_Compra, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), ISNULL(Detalle_Cantidad_Entrada, 0) + ISNULL(Detalle_Bonificacion, 0),
+           Detalle_Costo_Neto, 'LOC', @Boleta_Id, @Prov_Id
+    FROM Boleta_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Orden_Local_Detalle SET
+        Detalle_Recibido = ISNULL(Detalle_Recibido, 0) + (SELECT ISNULL(SUM(D.Detalle_Cantidad_Entrada), 0) FROM Boleta_Local_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Local_Detalle.Articulo_Id),
+        Detalle_Recibido_Bonifica = ISNULL(Detalle_Recibido_Bonifica, 0) + (SELECT ISNULL(SUM(D.Detalle_Bonificacion), 0) FROM Boleta_Local_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Local_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+      AND Detalle_Id = (SELECT MIN(O.Detalle_Id) FROM Orden_Local_Detalle O
+                        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = Orden_Local_Detalle.Articulo_Id)
+    IF @Mantener_Transito = 0
+    BEGIN
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, O.Articulo_Id, GETDATE(),
+               -(SELECT CASE WHEN SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) > ISNULL(O.Detalle_Cantidad_Transito, 0)
+                             THEN ISNULL(O.Detalle_Cantidad_Transito, 0) ELSE SUM(ISNULL(D.Detalle_Cantidad_Entrada, 0) + ISNULL(D.Detalle_Bonificacion, 0)) END
+                 FROM Boleta_Local_Detalle D
+                 WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = O.Articulo_Id),
+               'BLO', @Boleta_Id, 'S'
+        FROM Orden_Local_Detalle O
+        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND ISNULL(O.Detalle_Cantidad_Transito, 0) > 0
+          AND O.Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Local_Detalle D
+                                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+        UPDATE Orden_Local_Detalle SET Detalle_Cantidad_Transito = ISNULL(Detalle_Cantidad_Transito, 0) + ISNULL((SELECT SUM(T.Cola_Cantidad) FROM Inv_Cola_Transito T
+            WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id AND T.Documento_Tipo = 'BLO' AND T.Documento_Id = @Boleta_Id
+              AND T.Articulo_Id = Orden_Local_Detalle.Articulo_Id), 0)
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Detalle_Cantidad_Transito, 0) > 0
+    END
+    IF NOT EXISTS (SELECT 1 FROM Orden_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+                   AND ISNULL(Detalle_Recibido, 0) < ISNULL(Detalle_Cantidad, 0) - ISNULL(Detalle_Cancelado, 0))
+        UPDATE Orden_Local_Encabezado SET Orden_Estado = 'RE' WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND Orden_Estado = 'AP'
+    INSERT INTO Boleta_Local_Encabezado_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Orden_Id, Prov_Id, Agencia_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal,
+        Boleta_Descuento, Boleta_Impuesto, Boleta_Gasto, Boleta_Total, Boleta_Bonificacion_Monto, Boleta_Estado, Boleta_Fecha_Aplica, Boleta_Usuario_Aplica,
+        Boleta_Fecha_Calculo, Boleta_Usuario_Calculo, Boleta_Subtotal_Dolar, Prov_Distribuye, Boleta_Gasto_Externo, Boleta_Gasto_Externo_Prorrateo)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Orden_Id, Prov_Id, Agencia_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal,
+        Boleta_Descuento, Boleta_Impuesto, Boleta_Gasto, Boleta_Total, Boleta_Bonificacion_Monto, 'AP', GETDATE(), @Usuario_Id,
+        Boleta_Fecha_Calculo, Boleta_Usuario_Calculo, Boleta_Subtotal_Dolar, Prov_Distribuye, Boleta_Gasto_Externo, Boleta_Gasto_Externo_Prorrateo
+    FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Local_Detalle_Hist (Detalle_Num_Factura, Emp_Id, Boleta_Id, Articulo_Id, Detalle_Art_Nombre, Detalle_Tipo_Linea, Detalle_Cantidad_Facturada,
+        Detalle_Cantidad_Scaneo, Detalle_Cantidad_Entrada, Detalle_Costo_Bruto, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Impuesto, Detalle_Total, Suc_Id,
+        Bodega_Id, Detalle_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto, Detalle_Cantidad_Pedida, Detalle_Bonificacion, Detalle_Porc_Descuento,
+        Detalle_Porc_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Gasto, Detalle_Gasto_Externo, Detalle_Bonificacion_Monto,
+        Detalle_Costo_Promedio_Inv, Detalle_Ultimo_Costo_Inv, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Bonifica_CalcIV,
+        Detalle_Auditado, Detalle_Bonifica_AfectaCosto, Detalle_Costo_Bruto_Orden, Detalle_Descuento_Orden, Detalle_Impuesto_Orden, Detalle_Impuesto_Bonifica,
+        Detalle_Pronto_Pago, Detalle_Porc_Pronto_Pago, Detalle_Costo_Neto_Dolar, Detalle_Ultimo_Costo_Inv_Dolar)
+    SELECT Detalle_Num_Factura, Emp_Id, Boleta_Id, Articulo_Id, Detalle_Art_Nombre, Detalle_Tipo_Linea, Detalle_Cantidad_Facturada,
+        Detalle_Cantidad_Scaneo, Detalle_Cantidad_Entrada, Detalle_Costo_Bruto, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Impuesto, Detalle_Total, Suc_Id,
+        Bodega_Id, Detalle_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto, Detalle_Cantidad_Pedida, Detalle_Bonificacion, Detalle_Porc_Descuento,
+        Detalle_Porc_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Gasto, Detalle_Gasto_Externo, Detalle_Bonificacion_Monto,
+        Detalle_Costo_Promedio_Inv, Detalle_Ultimo_Costo_Inv, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Bonifica_CalcIV,
+        Detalle_Auditado, Detalle_Bonifica_AfectaCosto, Detalle_Costo_Bruto_Orden, Detalle_Descuento_Orden, Detalle_Impuesto_Orden, Detalle_Impuesto_Bonifica,
+        Detalle_Pronto_Pago, Detalle_Porc_Pronto_Pago, Detalle_Costo_Neto_Dolar, Detalle_Ultimo_Costo_Inv_Dolar
+    FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- Inv_Ajuste_Costo_Aplicar: applies a cost adjustment (TAjusteCosto.Aplicar): each line's article takes its
+-- new cost in the line's branch (the header's when the line names none), a child code that inherits takes
+-- it divided by its unit factor; the adjustment goes to the history tables as AP by the user, where
+-- applied adjustments are read.
+CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Aplicar @Emp_Id int, @Suc_Id int, @Ajuste_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+                   AND ISNULL(Ajuste_Estado, '') <> 'AP')
+        RETURN;
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo) FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id)
+    WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id)
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo / D.Detalle_Factor_Unitario) FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Detalle_Codigo_Hijo = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id AND D.Detalle_Hijo_Hereda_Precio = 1 AND D.Detalle_Factor_Unitario > 0)
+    WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Inv_Ajuste_Costo_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Ajuste_Id = @Ajuste_Id AND D.Detalle_Codigo_Hijo = Articulo_x_Sucursal.Articulo_Id
+              AND ISNULL(D.Suc_Id_Detalle, @Suc_Id) = Articulo_x_Sucursal.Suc_Id AND D.Detalle_Hijo_Hereda_Precio = 1 AND D.Detalle_Factor_Unitario > 0)
+    INSERT INTO Inv_Ajuste_Costo_Encabezado_Hist (Emp_Id, Suc_Id, Ajuste_Id, Consecutivo, Ajuste_Tipo, Ajuste_Comentario, Ajuste_Estado, Ajuste_Usuario_Crea,
+        Ajuste_Fecha_Crea, Ajuste_Usuario_Aplica, Ajuste_Fecha_Aplica, Ajuste_Costo_Actual, Ajuste_Costo_Nuevo, Ajuste_Costo_Diferencia)
+    SELECT Emp_Id, Suc_Id, Ajuste_Id, Consecutivo, Ajuste_Tipo, Ajuste_Comentario, 'AP', Ajuste_Usuario_Crea,
+        Ajuste_Fecha_Crea, @Usuario_Id, GETDATE(), Ajuste_Costo_Actual, Ajuste_Costo_Nuevo, Ajuste_Costo_Diferencia
+    FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    INSERT INTO INV_Ajuste_Costo_Detalle_Hist (Emp_id, Suc_id, Suc_Id_Detalle, Ajuste_Id, Detalle_Id, Articulo_Id, Articulo_Existencia, Detalle_Costo_Actual,
+        Detalle_Costo_Nuevo, Detalle_Diferencia_Costo, Detalle_Codigo_Hijo, Detalle_Codigo_Padre, Detalle_Hijo_Hereda_Precio, Detalle_Considera_Existencia,
+        Detalle_Factor_Unitario, Detalle_Modifica_Precio)
+    SELECT Emp_Id, Suc_Id, Suc_Id_Detalle, Ajuste_Id, Detalle_Id, Articulo_Id, Articulo_Existencia, Detalle_Costo_Actual,
+        Detalle_Costo_Nuevo, Detalle_Diferencia_Costo, Detalle_Codigo_Hijo, Detalle_Codigo_Padre, Detalle_Hijo_Hereda_Precio, Detalle_Considera_Existencia,
+        Detalle_Factor_Unitario, Detalle_Modifica_Precio
+    FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    DELETE FROM Inv_Ajuste_Costo_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+    DELETE FROM Inv_Ajuste_Costo_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Ajuste_Id = @Ajuste_Id
+END
+GO
+-- Inv_Orden_Exterior_Aplicar: applies a foreign purchase order (TOrdenExterior.Aplicar): its lines go into
+-- transit for its warehouse (EXT, the order's number) and the order is marked AP by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Orden_Estado FROM Orden_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    IF @Estado IS NULL OR @Estado IN ('AP', 'AN')
+        RETURN;
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), SUM(ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonifica, 0)), 'EXT', @Orden_Id, 'E'
+    FROM Orden_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+    GROUP BY Articulo_Id
+    UPDATE Orden_Exterior_Encabezado SET Orden_Estado = 'AP', Orden_Fecha_Aplica = GETDATE(), Orden_Usuario_Aplica = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Orden_Exterior_Reversa_Transitos: finishes a foreign order (TOrdenExterior.Finalizar_Orden): what it
+-- still has in transit (its EXT and OAF rows) leaves the transit.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Reversa_Transitos @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -SUM(Cola_Cantidad), 'EXT', @Orden_Id, 'S'
+    FROM Inv_Cola_Transito
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Documento_Id = @Orden_Id AND Documento_Tipo IN ('EXT', 'OAF')
+    GROUP BY Articulo_Id
+    HAVING SUM(Cola_Cantidad) > 0
+END
+GO
+-- Inv_Orden_Exterior_Anular: annuls a foreign order (TOrdenExterior.Anular): its remaining transit leaves and
+-- the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Orden_Exterior_Anular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Orden_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id AND ISNULL(Orden_Estado, '') <> 'AN')
+        RETURN;
+    EXEC dbo.Inv_Orden_Exterior_Reversa_Transitos @Emp_Id, @Suc_Id, @Bodega_Id, @Orden_Id
+    UPDATE Orden_Exterior_Encabezado SET Orden_Estado = 'AN', Orden_Fecha_Anula = GETDATE(), Orden_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+END
+GO
+-- Inv_Boleta_Exterior_Aplicar: applies a foreign goods receipt (TBoletaExterior.Aplicar). Each article's
+-- quantity (plus bonus) enters the warehouse (firm or consignment stock); the branch cost becomes the
+-- weighted average with the unit cost of the import costing (the receipt's net cost where the costing has
+-- none), the last cost that one (in dollars at the rate given); movement rows EXT; the order's lines count
+-- what was received and, unless kept, it leaves the order's transit. The receipt goes to history as AP.
+CREATE PROCEDURE dbo.Inv_Boleta_Exterior_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Calculo_Id int, @Prov_Id int,
+    @Consignacion bit, @Usuario_Id int, @Tipo_Cambio float, @Mantener_Transito bit = 0 AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Orden_Id int
+    IF NOT EXISTS (SELECT 1 FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+                   AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Orden_Id = Orden_Id FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Exterior_Detalle SET Detalle_Costo_Neto = (SELECT MAX(C.Detalle_Costo_Unitario) FROM Calculo_Detalle C
+            WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id AND C.Calculo_Id = @Calculo_Id AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+      AND EXISTS (SELECT 1 FROM Calculo_Detalle C WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id AND C.Calculo_Id = @Calculo_Id
+                  AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id AND C.Detalle_Costo_Unitario > 0)
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_Exterior_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_Exterior_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_Exterior_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Exterior_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0),
+            AxS_Costo_Actual),
+        AxS_Ultimo_Costo = (SELECT MAX(D.Detalle_Costo_Neto) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id),
+        AxS_Ultimo_Costo_Dolar = (SELECT MAX(D.Detalle_Costo_Neto) / NULLIF(@Tipo_Cambio, 0) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET
+        AxB_Cant_Ult_Compra = (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Ult_Compra = GETDATE(), AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + ISNULL(AxB_Cant_Ult_Compra, 0),
+        AxB_Existencia_Consignacion = ISNULL(AxB_Existencia_Consignacion, 0) + CASE WHEN @Consignacion = 1 THEN ISNULL(AxB_Cant_Ult_Compra, 0) ELSE 0 END,
+        AxB_Existencia_Firme = ISNULL(AxB_Existencia_Firme, 0) + CASE WHEN @Consignacion = 1 THEN 0 ELSE ISNULL(AxB_Cant_Ult_Compra, 0) END
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), ISNULL(Detalle_Cantidad, 0) + ISNULL(Detalle_Bonificacion, 0), Detalle_Costo_Neto, 'EXT', @Boleta_Id, @Prov_Id
+    FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Orden_Exterior_Detalle SET Detalle_Recibido = ISNULL(Detalle_Recibido, 0) + (SELECT ISNULL(SUM(D.Detalle_Cantidad), 0) FROM Boleta_Exterior_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Orden_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Orden_Id = @Orden_Id
+      AND Detalle_Id = (SELECT MIN(O.Detalle_Id) FROM Orden_Exterior_Detalle O
+                        WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = Orden_Exterior_Detalle.Articulo_Id)
+    IF @Mantener_Transito = 0
+        INSERT INTO Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo)
+        SELECT @Emp_Id, @Suc_Id, @Bodega_Id, T.Articulo_Id, GETDATE(),
+               -(SELECT CASE WHEN SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) > SUM(T.Cola_Cantidad) THEN SUM(T.Cola_Cantidad)
+                             ELSE SUM(ISNULL(D.Detalle_Cantidad, 0) + ISNULL(D.Detalle_Bonificacion, 0)) END
+                 FROM Boleta_Exterior_Detalle D
+                 WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = T.Articulo_Id),
+               'EXT', @Orden_Id, 'S'
+        FROM Inv_Cola_Transito T
+        WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id AND T.Documento_Id = @Orden_Id AND T.Documento_Tipo IN ('EXT', 'OAF')
+          AND T.Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_Exterior_Detalle D
+                                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+        GROUP BY T.Articulo_Id
+        HAVING SUM(T.Cola_Cantidad) > 0
+    INSERT INTO Boleta_Exterior_Encabezado_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Calculo_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal, Boleta_Descuento,
+        Boleta_Impuesto, Boleta_Total, Boleta_Estado, Boleta_Fecha_Aplica, Boleta_Usuario_Aplica, Boleta_Fecha_Anula, Boleta_Usuario_Anula, Boleta_Subtotal_Dolar, Orden_Id, Prov_id)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Calculo_Id, Usuario_Id, Boleta_Fecha, Boleta_Subtotal, Boleta_Descuento,
+        Boleta_Impuesto, Boleta_Total, 'AP', GETDATE(), @Usuario_Id, Boleta_Fecha_Anula, Boleta_Usuario_Anula, Boleta_Subtotal_Dolar, Orden_Id, Prov_id
+    FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Exterior_Detalle_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto,
+        Detalle_Cantidad, Detalle_Cantidad_Calculo, Detalle_Bonificacion, Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto,
+        Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Total, Detalle_Costo_Promedio_Inv, Detalle_Costo_Neto_Dolar,
+        Detalle_Ultimo_Costo_Inv_Dolar, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Ultimo_Costo_Inv)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Transito, Detalle_Bulto,
+        Detalle_Cantidad, Detalle_Cantidad_Calculo, Detalle_Bonificacion, Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto,
+        Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto, Detalle_SubTotal_Neto, Detalle_Total, Detalle_Costo_Promedio_Inv, Detalle_Costo_Neto_Dolar,
+        Detalle_Ultimo_Costo_Inv_Dolar, Detalle_Tipo_Cambio, Detalle_Factor_Unidades, Detalle_Pedido_Esp, Detalle_Ultimo_Costo_Inv
+    FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Exterior_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- Inv_Pedido_Aplicar: applies a branch's order to its distribution centre (TPedido.Aplicar): the ordered
+-- quantities are committed in the centre's warehouse and the order is marked AP.
+CREATE PROCEDURE dbo.Inv_Pedido_Aplicar @Emp_Id int, @Suc_Id int, @Cedi_Id int, @Bodega_Cedi int, @Pedido_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND ISNULL(Pedido_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Cedi_Id, @Bodega_Cedi, D.Articulo_Id, 0, 0, 1 FROM Pedido_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Cedi_Id AND B.Bodega_Id = @Bodega_Cedi AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) + (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Pedido_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Cedi
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Pedido_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id)
+    UPDATE Pedido_Encabezado SET Pedido_Estado = 'AP', Pedido_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+END
+GO
+-- Inv_Pedido_Anular: annuls a branch's order (TPedido.Anular): an applied order releases what it committed
+-- in the centre's warehouse; the order is marked AN by the user.
+CREATE PROCEDURE dbo.Inv_Pedido_Anular @Emp_Id int, @Suc_Id int, @Cedi_Id int, @Bodega_Cedi int, @Pedido_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Estado varchar(10)
+    SELECT @Estado = Pedido_Estado FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    IF @Estado IS NULL OR @Estado = 'AN'
+        RETURN;
+    IF @Estado = 'AP'
+        UPDATE Articulo_X_Bodega SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) - (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Pedido_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id)
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @Cedi_Id AND Bodega_Id = @Bodega_Cedi
+          AND Articulo_Id IN (SELECT D.Articulo_Id FROM Pedido_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id)
+    UPDATE Pedido_Encabezado SET Pedido_Estado = 'AN', Pedido_Fecha_Anula = GETDATE(), Pedido_Usuario_Anula = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+END
+GO
+-- INV_Dev_Proveedor_Aplicar: applies a return to a supplier (TDevolucionProveedor.Aplicar): the returned
+-- quantities leave the warehouse's stock (movement rows DEV) and the return is marked AP by the user.
+CREATE PROCEDURE dbo.INV_Dev_Proveedor_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Devolucion_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Prov_Id int
+    IF NOT EXISTS (SELECT 1 FROM Inv_Dev_Proveedor_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+                   AND Devolucion_Id = @Devolucion_Id AND ISNULL(Devolucion_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Prov_Id = Proveedor_Id FROM Inv_Dev_Proveedor_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) - (SELECT SUM(ISNULL(D.Detalle_Cantidad, 0)) FROM Inv_Dev_Proveedor_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Devolucion_Id = @Devolucion_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Dev_Proveedor_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Devolucion_Id = @Devolucion_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), -ISNULL(Detalle_Cantidad, 0), Detalle_Costo_Neto, 'DEV', @Devolucion_Id, @Prov_Id
+    FROM Inv_Dev_Proveedor_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+    UPDATE Inv_Dev_Proveedor_Encabezado SET Devolucion_Estado = 'AP', Devolucion_Usuario_Aplica = @Usuario_Id, Devolucion_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Devolucion_Id = @Devolucion_Id
+END
+GO
+-- Inv_Nota_Credito_Aplicar: applies a supplier's credit note on costs (TNotaCreditoEncabezado): each line's
+-- article takes its new cost in the note's branch (every branch when the note names none); the note is
+-- marked AP by the user.
+CREATE PROCEDURE dbo.Inv_Nota_Credito_Aplicar @Emp_Id int, @Nota_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Suc_Id int
+    IF NOT EXISTS (SELECT 1 FROM Inv_Nota_Credito_Encabezado WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id AND ISNULL(Nota_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    SELECT @Suc_Id = ISNULL(Suc_Id, 0) FROM Inv_Nota_Credito_Encabezado WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(D.Detalle_Costo_Nuevo) FROM Inv_Nota_Credito_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Nota_Id = @Nota_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND (@Suc_Id = 0 OR Suc_Id = @Suc_Id)
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Nota_Credito_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Nota_Id = @Nota_Id)
+    UPDATE Inv_Nota_Credito_Encabezado SET Nota_Estado = 'AP', Nota_Usuario_Aplica = @Usuario_Id, Nota_Fecha_Aplica = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Nota_Id = @Nota_Id
+END
+GO
+-- Inv_Boleta_Cedi_Aplicar: applies the receipt of goods sent by the distribution centre (TBoletaCedi): the
+-- received quantities enter the branch's warehouse at the receipt's cost (weighted into the branch cost;
+-- movement rows CED), the dispatch is dated received and the receipt goes to history as AP.
+CREATE PROCEDURE dbo.Inv_Boleta_Cedi_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Cedi_Id int, @Boleta_Id int, @Pedido_Id int, @SubPedido_Id int,
+    @Tipo_Cambio float AS
+BEGIN
+    SET NOCOUNT ON;
+    IF NOT EXISTS (SELECT 1 FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+                   AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN'))
+        RETURN;
+    UPDATE Boleta_CEDI_Detalle SET Detalle_Cantidad_Recibida = Detalle_Cantidad
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Detalle_Cantidad_Recibida IS NULL
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, D.Articulo_Id, 0 FROM Boleta_CEDI_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Sucursal S WHERE S.Emp_Id = @Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = D.Articulo_Id)
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT @Emp_Id, @Suc_Id, @Bodega_Id, D.Articulo_Id, 0, 0, 1 FROM Boleta_CEDI_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = D.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id
+                AND B.Suc_Id = @Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + ISNULL((SELECT SUM(D.Detalle_Cantidad_Recibida * ISNULL(D.Detalle_Costo_Neto, 0)) FROM Boleta_CEDI_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id
+                AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + ISNULL((SELECT SUM(D.Detalle_Cantidad_Recibida) FROM Boleta_CEDI_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_x_Sucursal.Articulo_Id), 0), 0),
+            AxS_Costo_Actual),
+        AxS_Costo_Actual_Dolar = AxS_Costo_Actual / NULLIF(@Tipo_Cambio, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_CEDI_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    UPDATE Articulo_X_Bodega SET AxB_Existencia = ISNULL(AxB_Existencia, 0) + (SELECT SUM(D.Detalle_Cantidad_Recibida) FROM Boleta_CEDI_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id AND D.Articulo_Id = Articulo_X_Bodega.Articulo_Id),
+        AxB_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Boleta_CEDI_Detalle D
+                          WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, Articulo_Id, GETDATE(), Detalle_Cantidad_Recibida, Detalle_Costo_Neto, 'CED', @Boleta_Id, @Cedi_Id
+    FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Inv_Despacho_Encabezado SET Desp_Fecha_Recibido = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND SubPedido_Id = @SubPedido_Id
+    INSERT INTO Boleta_CEDI_Encabezado_Hist (Boleta_Id, Emp_Id, Suc_Id, Bodega_Id, Cedi_Id, Pedido_Id, SubPedido_Id, Guia_Id, Boleta_Usuario_Crea, Boleta_Fecha_Crea,
+        Boleta_Usuario_Aplica, Boleta_Fecha_Aplica, Boleta_Costo_Bruto, Boleta_Descuento, Boleta_Impuesto, Boleta_Costo_Neto, Boleta_Estado, Prov_distribuye,
+        Boleta_Cedi_Observacion, Consecutivo, Boleta_Fecha_Recibe_Prov, Boleta_Costo_Neto_Dolar)
+    SELECT Boleta_Id, Emp_Id, Suc_Id, Bodega_Id, Cedi_Id, Pedido_Id, SubPedido_Id, Guia_Id, Boleta_Usuario_Crea, Boleta_Fecha_Crea,
+        Boleta_Usuario_Aplica, GETDATE(), Boleta_Costo_Bruto, Boleta_Descuento, Boleta_Impuesto, Boleta_Costo_Neto, 'AP', Prov_distribuye,
+        Boleta_Cedi_Observacion, Consecutivo, Boleta_Fecha_Recibe_Prov, Boleta_Costo_Neto_Dolar
+    FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_CEDI_Detalle_Hist (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Costo_Bruto,
+        Detalle_Descuento, Detalle_Impuesto, Detalle_Costo_Neto, Detalle_Cantidad_Recibida, Detalle_Cantidad, Detalle_Costo_Neto_Dolar, Detalle_Tipo_Cambio)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Costo_Bruto,
+        Detalle_Descuento, Detalle_Impuesto, Detalle_Costo_Neto, Detalle_Cantidad_Recibida, Detalle_Cantidad, Detalle_Costo_Neto_Dolar, Detalle_Tipo_Cambio
+    FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_CEDI_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_CEDI_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- INV_Boleta_Local_Calcular: calculates a local goods receipt (TBoletaLocal.Calcular): each line's amounts
+-- from its entered quantity and costs, the header's totals, the differences against the order (what was
+-- ordered and at what cost, kept in Inv_Entrada_Diferencia as LOCAL), and the user and date of the
+-- calculation; returns the articles entered on more than one line (the caller's "Duplicadas").
+CREATE PROCEDURE dbo.INV_Boleta_Local_Calcular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Orden_Id int, @Prov_Id int,
+    @Agencia_Id int, @Tipo_Diferencia int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Boleta_Local_Detalle SET
+        Detalle_SubTotal_Bruto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0),
+        Detalle_Descuento = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * ISNULL(Detalle_Porc_Descuento, 0) / 100,
+        Detalle_Costo_Neto = ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_SubTotal_Neto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_Impuesto = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * ISNULL(Detalle_Porc_Impuesto, 0) / 100,
+        Detalle_Total = ISNULL(Detalle_Cantidad_Entrada, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * (1 + ISNULL(Detalle_Porc_Impuesto, 0) / 100)
+            + ISNULL(Detalle_Gasto, 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Local_Encabezado SET
+        Boleta_Subtotal = ISNULL((SELECT SUM(D.Detalle_SubTotal_Bruto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Descuento = ISNULL((SELECT SUM(D.Detalle_Descuento) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Impuesto = ISNULL((SELECT SUM(D.Detalle_Impuesto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Gasto = ISNULL((SELECT SUM(D.Detalle_Gasto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Bonificacion_Monto = ISNULL((SELECT SUM(D.Detalle_Bonificacion_Monto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Total = ISNULL((SELECT SUM(D.Detalle_Total) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Fecha_Calculo = GETDATE(), Boleta_Usuario_Calculo = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Inv_Entrada_Diferencia WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'LOCAL'
+    INSERT INTO Inv_Entrada_Diferencia (Emp_Id, Suc_Id, Bodega_Id, Orden_Id, Boleta_Id, Articulo_Id, Boleta_Art_Nombre, Prov_Id, Agencia_Id, Orden_Cantidad,
+        Orden_Costo_Neto, Factura_Cantidad, Boleta_Cantidad, Boleta_Costo_Neto, Boleta_Scaneo, Detalle_Faltante, Detalle_Devolucion, Detalle_Dif_Costo, Tipo_Id,
+        Boleta_Bonificacion, Boleta_Costo_Bruto, Boleta_Descuento)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, @Orden_Id, @Boleta_Id, D.Articulo_Id, D.Detalle_Art_Nombre, @Prov_Id, @Agencia_Id, ISNULL(O.Detalle_Cantidad, 0),
+        ISNULL(O.Detalle_Costo_Neto, 0), D.Detalle_Cantidad_Facturada, D.Detalle_Cantidad_Entrada, D.Detalle_Costo_Neto, D.Detalle_Cantidad_Scaneo,
+        CASE WHEN ISNULL(O.Detalle_Cantidad, 0) > ISNULL(D.Detalle_Cantidad_Entrada, 0) THEN ISNULL(O.Detalle_Cantidad, 0) - ISNULL(D.Detalle_Cantidad_Entrada, 0) ELSE 0 END,
+        CASE WHEN ISNULL(D.Detalle_Cantidad_Entrada, 0) > ISNULL(O.Detalle_Cantidad, 0) THEN ISNULL(D.Detalle_Cantidad_Entrada, 0) - ISNULL(O.Detalle_Cantidad, 0) ELSE 0 END,
+        ISNULL(D.Detalle_Costo_Neto, 0) - ISNULL(O.Detalle_Costo_Neto, 0), 'LOCAL', D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento
+    FROM Boleta_Local_Detalle D
+    LEFT JOIN Orden_Local_Detalle O ON O.Emp_Id = D.Emp_Id AND O.Suc_Id = D.Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id
+      AND (ISNULL(O.Detalle_Cantidad, 0) <> ISNULL(D.Detalle_Cantidad_Entrada, 0) OR ISNULL(O.Detalle_Costo_Neto, 0) <> ISNULL(D.Detalle_Costo_Neto, 0));
+    SELECT Articulo_Id, COUNT(*) AS Lineas, SUM(Detalle_Cantidad_Entrada) AS Cantidad
+    FROM Boleta_Local_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    GROUP BY Articulo_Id
+    HAVING COUNT(*) > 1
+END
+GO
+-- INV_Boleta_Exterior_Calcular: calculates a foreign goods receipt (TBoletaExterior.Calcular): each line's
+-- amounts from its quantity and costs, the header's totals, and the differences against the quantities of
+-- the import costing (Inv_Entrada_Diferencia, EXTERIOR).
+CREATE PROCEDURE dbo.INV_Boleta_Exterior_Calcular @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int, @Calculo_Id int, @Tipo_Diferencia int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Boleta_Exterior_Detalle SET
+        Detalle_SubTotal_Bruto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0),
+        Detalle_Descuento = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * ISNULL(Detalle_Porc_Descuento, 0) / 100,
+        Detalle_Costo_Neto = ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_SubTotal_Neto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100),
+        Detalle_Impuesto = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * ISNULL(Detalle_Porc_Impuesto, 0) / 100,
+        Detalle_Total = ISNULL(Detalle_Cantidad, 0) * ISNULL(Detalle_Costo_Bruto, 0) * (1 - ISNULL(Detalle_Porc_Descuento, 0) / 100) * (1 + ISNULL(Detalle_Porc_Impuesto, 0) / 100),
+        Detalle_Cantidad_Calculo = (SELECT SUM(C.Detalle_Cantidad) FROM Calculo_Detalle C WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id
+            AND C.Calculo_Id = @Calculo_Id AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    UPDATE Boleta_Exterior_Encabezado SET
+        Boleta_Subtotal = ISNULL((SELECT SUM(D.Detalle_SubTotal_Bruto) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Descuento = ISNULL((SELECT SUM(D.Detalle_Descuento) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Impuesto = ISNULL((SELECT SUM(D.Detalle_Impuesto) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Total = ISNULL((SELECT SUM(D.Detalle_Total) FROM Boleta_Exterior_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Inv_Entrada_Diferencia WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'EXTERIOR'
+    INSERT INTO Inv_Entrada_Diferencia (Emp_Id, Suc_Id, Bodega_Id, Orden_Id, Boleta_Id, Articulo_Id, Orden_Cantidad, Boleta_Cantidad, Boleta_Costo_Neto,
+        Detalle_Faltante, Detalle_Devolucion, Tipo_Id)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, @Calculo_Id, @Boleta_Id, Articulo_Id, ISNULL(Detalle_Cantidad_Calculo, 0), Detalle_Cantidad, Detalle_Costo_Neto,
+        CASE WHEN ISNULL(Detalle_Cantidad_Calculo, 0) > ISNULL(Detalle_Cantidad, 0) THEN ISNULL(Detalle_Cantidad_Calculo, 0) - ISNULL(Detalle_Cantidad, 0) ELSE 0 END,
+        CASE WHEN ISNULL(Detalle_Cantidad, 0) > ISNULL(Detalle_Cantidad_Calculo, 0) THEN ISNULL(Detalle_Cantidad, 0) - ISNULL(Detalle_Cantidad_Calculo, 0) ELSE 0 END, 'EXTERIOR'
+    FROM Boleta_Exterior_Detalle
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND ISNULL(Detalle_Cantidad_Calculo, 0) <> ISNULL(Detalle_Cantidad, 0)
+END
+GO
+-- INV_Calculo_Impt_Autorizar: authorises an import costing (TOrdenCalculo): the costing is marked AU with the
+-- authorising user and date.
+CREATE PROCEDURE dbo.INV_Calculo_Impt_Autorizar @Emp_Id int, @Suc_Id int, @Calculo_Id int, @Orden_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Calculo_Encabezado SET Calculo_Estado = 'AU', Calculo_Usuario_Autoriza = @Usuario_Id, Calculo_Fecha_Autoriza = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Calculo_Id = @Calculo_Id AND ISNULL(Calculo_Estado, '') NOT IN ('AP', 'AN')
+END
+GO
+-- Inv_Calculo_Precios_Aplicar: applies the prices calculated for an import costing (TCalculoPreciosExt): each
+-- article takes the final prices 1 to 6 of its line in the branch (a price left at 0 keeps the current one).
+CREATE PROCEDURE dbo.Inv_Calculo_Precios_Aplicar @Emp_Id int, @Suc_Id int, @Calculo_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Precio1 = ISNULL((SELECT MAX(P.Detalle_Precio_Final1) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final1 > 0), AxS_Precio1),
+        AxS_Precio2 = ISNULL((SELECT MAX(P.Detalle_Precio_Final2) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final2 > 0), AxS_Precio2),
+        AxS_Precio3 = ISNULL((SELECT MAX(P.Detalle_Precio_Final3) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final3 > 0), AxS_Precio3),
+        AxS_Precio4 = ISNULL((SELECT MAX(P.Detalle_Precio_Final4) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final4 > 0), AxS_Precio4),
+        AxS_Precio5 = ISNULL((SELECT MAX(P.Detalle_Precio_Final5) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final5 > 0), AxS_Precio5),
+        AxS_Precio6 = ISNULL((SELECT MAX(P.Detalle_Precio_Final6) FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final6 > 0), AxS_Precio6)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT P.Articulo_Id FROM Calculo_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Calculo_Id = @Calculo_Id)
+END
+GO
+-- Inv_Calculo_Precios_Local_Aplicar: applies the prices calculated for a local receipt (TCalculoPreciosLocal):
+-- each article takes the final prices 1 to 6 of its line in the branch (0 keeps the current one); the
+-- lines are marked AP.
+CREATE PROCEDURE dbo.Inv_Calculo_Precios_Local_Aplicar @Emp_Id int, @Suc_Id int, @Boleta_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Precio1 = ISNULL((SELECT MAX(P.Detalle_Precio_Final1) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final1 > 0), AxS_Precio1),
+        AxS_Precio2 = ISNULL((SELECT MAX(P.Detalle_Precio_Final2) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final2 > 0), AxS_Precio2),
+        AxS_Precio3 = ISNULL((SELECT MAX(P.Detalle_Precio_Final3) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final3 > 0), AxS_Precio3),
+        AxS_Precio4 = ISNULL((SELECT MAX(P.Detalle_Precio_Final4) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final4 > 0), AxS_Precio4),
+        AxS_Precio5 = ISNULL((SELECT MAX(P.Detalle_Precio_Final5) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final5 > 0), AxS_Precio5),
+        AxS_Precio6 = ISNULL((SELECT MAX(P.Detalle_Precio_Final6) FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id AND P.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND P.Detalle_Precio_Final6 > 0), AxS_Precio6)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+      AND Articulo_Id IN (SELECT P.Articulo_Id FROM Boleta_Local_Detalle_Precios P WHERE P.Emp_Id = @Emp_Id AND P.Suc_Id = @Suc_Id AND P.Boleta_Id = @Boleta_Id)
+    UPDATE Boleta_Local_Detalle_Precios SET Detalle_Estado = 'AP' WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- INV_Movimiento_Verificar_Disp: the lines of an inventory movement whose quantity exceeds the stock of its
+-- warehouse (the caller's "Articulos", shaped as its ExistenciasNegativas).
+CREATE PROCEDURE dbo.INV_Movimiento_Verificar_Disp @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Mov_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT D.Emp_Id, D.Suc_Id, D.Bodega_Id, D.Mov_Id, D.Articulo_Id, A.Articulo_Nombre, ISNULL(B.AxB_Existencia, 0) AS Existencia_Actual,
+           SUM(D.Detalle_Cantidad) AS Cantidad_Ajuste
+    FROM Mov_Inventario_Detalle D
+    INNER JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Articulo_X_Bodega B ON B.Emp_Id = D.Emp_Id AND B.Suc_Id = D.Suc_Id AND B.Bodega_Id = D.Bodega_Id AND B.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Mov_Id = @Mov_Id
+    GROUP BY D.Emp_Id, D.Suc_Id, D.Bodega_Id, D.Mov_Id, D.Articulo_Id, A.Articulo_Nombre, B.AxB_Existencia
+    HAVING SUM(D.Detalle_Cantidad) > ISNULL(B.AxB_Existencia, 0)
+END
+GO
+-- DemeExistenciaxArticulo: an article's stock in each warehouse of the branches of the same type as the given one.
+CREATE PROCEDURE dbo.DemeExistenciaxArticulo @Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT S.Suc_Id, S.Suc_Nombre, B.Bodega_Id, W.Bodega_Nombre, B.Articulo_Id, B.AxB_Existencia AS Existencia, B.AxB_Comprometido AS Comprometido,
+           ISNULL(B.AxB_Existencia, 0) - ISNULL(B.AxB_Comprometido, 0) AS Disponible
+    FROM Articulo_X_Bodega B
+    INNER JOIN Sucursal S ON S.Emp_Id = B.Emp_Id AND S.Suc_Id = B.Suc_Id
+    LEFT JOIN Bodega W ON W.Emp_Id = B.Emp_Id AND W.Suc_Id = B.Suc_Id AND W.Bodega_Id = B.Bodega_Id
+    WHERE B.Emp_Id = @Emp_Id AND B.Articulo_Id = @Articulo_Id
+      AND S.TipoSucursal_Id = (SELECT T.TipoSucursal_Id FROM Sucursal T WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id)
+    ORDER BY S.Suc_Id, B.Bodega_Id
+END
+GO
+-- Inv_Consulta_Movimiento_Inventario: the kardex of articles in a range of branches between two dates: each
+-- stock movement row (document type and number, quantity, net cost) with the balance it leaves.
+CREATE PROCEDURE dbo.Inv_Consulta_Movimiento_Inventario @Emp_Id int, @Suc_Desde int, @Suc_Hasta int, @Fecha_Desde datetime, @Fecha_Hasta datetime,
+    @Articulo_Desde varchar(50), @Articulo_Hasta varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT H.Suc_Id, S.Suc_Nombre, H.Bodega_Id, H.Articulo_Id, A.Articulo_Nombre, H.Cola_Fecha AS Fecha, H.Documento_Tipo, H.Documento_Id,
+           H.Cola_Cantidad AS Cantidad, H.Cola_Costo_Neto AS Costo_Neto,
+           SUM(H.Cola_Cantidad) OVER (PARTITION BY H.Suc_Id, H.Bodega_Id, H.Articulo_Id ORDER BY H.Cola_Fecha ROWS UNBOUNDED PRECEDING) AS Saldo
+    FROM INV_Cola_Existencias_Histo H
+    INNER JOIN Articulo A ON A.Emp_Id = H.Emp_Id AND A.Articulo_Id = H.Articulo_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = H.Emp_Id AND S.Suc_Id = H.Suc_Id
+    WHERE H.Emp_Id = @Emp_Id AND H.Suc_Id BETWEEN @Suc_Desde AND @Suc_Hasta AND H.Articulo_Id BETWEEN @Articulo_Desde AND @Articulo_Hasta
+      AND H.Cola_Fecha >= @Fecha_Desde AND H.Cola_Fecha < DATEADD(day, 1, @Fecha_Hasta)
+    ORDER BY H.Suc_Id, H.Bodega_Id, H.Articulo_Id, H.Cola_Fecha
+END
+GO
+-- P_Consulta_Inv_Cola_Existencias_Lote: the traceability of a lot of an article: its lot stock movements.
+CREATE PROCEDURE dbo.P_Consulta_Inv_Cola_Existencias_Lote @Emp_Id int, @Articulo_Id varchar(50), @Lote_Numero varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT L.Suc_Id, S.Suc_Nombre, L.Bodega_Id, L.Articulo_Id, A.Articulo_Nombre, L.Lote_Numero, L.Articulo_Fecha_Vence, L.Cola_Fecha AS Fecha,
+           L.Documento_Tipo, L.Documento_Id, L.Cola_Cantidad AS Cantidad, L.Prov_Id, L.Cliente_Id
+    FROM INV_Cola_Existencias_lote L
+    INNER JOIN Articulo A ON A.Emp_Id = L.Emp_Id AND A.Articulo_Id = L.Articulo_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = L.Emp_Id AND S.Suc_Id = L.Suc_Id
+    WHERE L.Emp_Id = @Emp_Id AND L.Articulo_Id = @Articulo_Id AND (@Lote_Numero = '' OR L.Lote_Numero = @Lote_Numero)
+    ORDER BY L.Cola_Fecha
+END
+GO
+-- Lista_PedidosPendientes: a distribution centre's applied orders not yet prepared, created between two dates
+-- (for a customer, or all with 0).
+CREATE PROCEDURE dbo.Lista_PedidosPendientes @Emp_Id int, @Cedi_Id int, @Fecha_Desde datetime, @Fecha_Hasta datetime, @Cliente_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT P.Emp_Id, P.Suc_Id, S.Suc_Nombre, P.Pedido_Id, P.CEDI_Id, P.Bodega_Cedi, P.Cliente_Id, P.Pedido_Fecha_Crea, P.Pedido_Fecha_Aplica,
+           P.Pedido_Lineas, P.Pedido_Cantidad, P.Pedido_Costo_Neto, P.Pedido_Observacion
+    FROM Pedido_Encabezado P
+    LEFT JOIN Sucursal S ON S.Emp_Id = P.Emp_Id AND S.Suc_Id = P.Suc_Id
+    WHERE P.Emp_Id = @Emp_Id AND P.CEDI_Id = @Cedi_Id AND P.Pedido_Estado = 'AP'
+      AND P.Pedido_Fecha_Crea >= @Fecha_Desde AND P.Pedido_Fecha_Crea < @Fecha_Hasta
+      AND (@Cliente_Id = 0 OR P.Cliente_Id = @Cliente_Id)
+    ORDER BY P.Pedido_Fecha_Crea, P.Pedido_Id
+END
+GO
+-- Rep_Boleta_Local: a local goods receipt for printing, current or applied: header, supplier and lines.
+CREATE PROCEDURE dbo.Rep_Boleta_Local @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT E.Emp_Id, E.Suc_Id, S.Suc_Nombre, E.Bodega_Id, E.Boleta_Id, E.Orden_Id, E.Prov_Id, P.Prov_Nombre, E.Boleta_Fecha, E.Boleta_Estado,
+           E.Boleta_Subtotal, E.Boleta_Descuento, E.Boleta_Impuesto, E.Boleta_Total, D.Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, D.Detalle_Num_Factura,
+           D.Detalle_Cantidad_Pedida, D.Detalle_Cantidad_Entrada, D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento, D.Detalle_Costo_Neto,
+           D.Detalle_Impuesto, D.Detalle_Total
+    FROM Boleta_Local_Encabezado E
+    INNER JOIN Boleta_Local_Detalle D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Bodega_Id = E.Bodega_Id AND D.Boleta_Id = E.Boleta_Id
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = E.Emp_Id AND P.Prov_Id = E.Prov_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = E.Emp_Id AND S.Suc_Id = E.Suc_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Suc_Id = @Suc_Id AND E.Bodega_Id = @Bodega_Id AND E.Boleta_Id = @Boleta_Id
+    UNION ALL
+    SELECT E.Emp_Id, E.Suc_Id, S.Suc_Nombre, E.Bodega_Id, E.Boleta_Id, E.Orden_Id, E.Prov_Id, P.Prov_Nombre, E.Boleta_Fecha, E.Boleta_Estado,
+           E.Boleta_Subtotal, E.Boleta_Descuento, E.Boleta_Impuesto, E.Boleta_Total, D.Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, D.Detalle_Num_Factura,
+           D.Detalle_Cantidad_Pedida, D.Detalle_Cantidad_Entrada, D.Detalle_Bonificacion, D.Detalle_Costo_Bruto, D.Detalle_Descuento, D.Detalle_Costo_Neto,
+           D.Detalle_Impuesto, D.Detalle_Total
+    FROM Boleta_Local_Encabezado_Hist E
+    INNER JOIN Boleta_Local_Detalle_Hist D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Bodega_Id = E.Bodega_Id AND D.Boleta_Id = E.Boleta_Id
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = E.Emp_Id AND P.Prov_Id = E.Prov_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = E.Emp_Id AND S.Suc_Id = E.Suc_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Suc_Id = @Suc_Id AND E.Bodega_Id = @Bodega_Id AND E.Boleta_Id = @Boleta_Id
+END
+GO
+-- Rep_Inv_PedidoEspecial_Prov: the articles of customers' special orders created between two dates, by the
+-- suppliers given (the article's suppliers), with the quantity ordered.
+CREATE PROCEDURE dbo.Rep_Inv_PedidoEspecial_Prov @Emp_Id int, @Proveedores varchar(max), @Fecha_Desde datetime, @Fecha_Hasta datetime AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT X.Prov_Id, P.Prov_Nombre, D.Articulo_Id, MAX(D.Articulo_Nombre) AS Articulo_Nombre, SUM(D.Detalle_Cantidad) AS Cantidad, COUNT(DISTINCT E.Pedido_Id) AS Pedidos
+    FROM INV_Pedidos_Esp_Encabezado E
+    INNER JOIN INV_Pedidos_Esp_Detalle D ON D.Emp_Id = E.Emp_Id AND D.Suc_Id = E.Suc_Id AND D.Pedido_Id = E.Pedido_Id
+    INNER JOIN Articulo_x_Proveedor X ON X.Emp_Id = D.Emp_Id AND X.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Proveedor P ON P.Emp_Id = X.Emp_Id AND P.Prov_Id = X.Prov_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.Pedido_Fecha_Crea >= @Fecha_Desde AND E.Pedido_Fecha_Crea < DATEADD(day, 1, @Fecha_Hasta)
+      AND ISNULL(E.Pedido_Estado, '') <> 'AN'
+      AND (@Proveedores = '' OR X.Prov_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Proveedores, ',') WHERE value <> ''))
+    GROUP BY X.Prov_Id, P.Prov_Nombre, D.Articulo_Id
+    ORDER BY X.Prov_Id, D.Articulo_Id
+END
+GO
+-- Estadistica_Temporada: an article's sales season: quantity and cost sold in each month of each year.
+CREATE PROCEDURE dbo.Estadistica_Temporada @Emp_Id int, @Articulo_Id varchar(50) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT DATEPART(year, Fecha_Id) AS Ano, DATEPART(month, Fecha_Id) AS Mes, SUM(Estadistica_Cantidad_Lineas) AS Cantidad, SUM(Estadistica_Costo) AS Costo
+    FROM Estadistica_Vta_Mes_Articulo
+    WHERE Emp_Id = @Emp_Id AND Articulo_Id = @Articulo_Id
+    GROUP BY DATEPART(year, Fecha_Id), DATEPART(month, Fecha_Id)
+    ORDER BY DATEPART(year, Fecha_Id), DATEPART(month, Fecha_Id)
+END
 GO
