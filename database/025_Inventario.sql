@@ -3466,3 +3466,237 @@ BEGIN
     ORDER BY DATEPART(year, Fecha_Id), DATEPART(month, Fecha_Id)
 END
 GO
+-- Com_Sugerido_Sucursal: the articles a branch's warehouse should order (TPedido and TOrdenLocal
+-- SugerirArticulos): for the articles of the houses, departments and type given (all with '' or 0) bought
+-- from the supplier and agency given (all with 0; from the distribution centre with order type 1), what
+-- lacks to cover the days of sale given (the article's maximum with 0 days) from the warehouse's stock plus
+-- transit less commitments, rounded up to whole packs, with the cost it would be bought at.
+CREATE PROCEDURE dbo.Com_Sugerido_Sucursal @Emp_Id int, @Tipo_Orden int, @Casas varchar(max), @Suc_Id int, @Bodega_Id int, @Cedi_Id int, @Prov_Id int,
+    @Agencia_Id int, @Dias_PVD int, @Tipo_Sugerido int, @Incluye_Pedido_Esp bit, @Incluye_Demanda bit, @Bonificacion_Cubre bit, @Tipo_Articulo int = 0,
+    @Departamentos varchar(max) = '' AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT R.Articulo_ID, R.Articulo_Nombre, R.Detalle_Existencia, R.Detalle_Transito, R.Detalle_Comprometido, R.Detalle_Existencia_Cedi,
+           R.Detalle_PromedioVentaDiaria, R.Detalle_Minimo_Existencia, R.Detalle_Maximo_Existencia, R.Detalle_Factor_Empaque, R.Detalle_Costo_Bruto,
+           CEILING(R.Falta / R.Detalle_Factor_Empaque) * R.Detalle_Factor_Empaque AS Detalle_Sugerido,
+           CEILING(R.Falta / R.Detalle_Factor_Empaque) * R.Detalle_Factor_Empaque AS Detalle_Cantidad
+    FROM (SELECT A.Articulo_Id AS Articulo_ID, A.Articulo_Nombre, ISNULL(B.AxB_Existencia, 0) AS Detalle_Existencia,
+                 ISNULL((SELECT SUM(T.Cola_Cantidad) FROM Inv_Cola_Transito T WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id
+                         AND T.Articulo_Id = A.Articulo_Id), 0) AS Detalle_Transito,
+                 ISNULL(B.AxB_Comprometido, 0) AS Detalle_Comprometido,
+                 ISNULL((SELECT SUM(C.AxB_Existencia) FROM Articulo_X_Bodega C WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Cedi_Id AND C.Articulo_Id = A.Articulo_Id), 0) AS Detalle_Existencia_Cedi,
+                 ISNULL(B.AxB_Promedio_Diario, 0) AS Detalle_PromedioVentaDiaria, ISNULL(A.Articulo_Rotacion_Minimo, 0) AS Detalle_Minimo_Existencia,
+                 ISNULL(A.Articulo_Rotacion_Maximo, 0) AS Detalle_Maximo_Existencia,
+                 CASE WHEN ISNULL(PA.AxPA_Factor_Empaque, ISNULL(P.Prov_Factor_Empaque, 0)) > 0 THEN ISNULL(PA.AxPA_Factor_Empaque, P.Prov_Factor_Empaque) ELSE 1 END AS Detalle_Factor_Empaque,
+                 CASE WHEN @Tipo_Orden = 1 THEN ISNULL((SELECT MAX(Y.AxS_Costo_Actual) FROM Articulo_x_Sucursal Y WHERE Y.Emp_Id = @Emp_Id AND Y.Suc_Id = @Cedi_Id
+                                                        AND Y.Articulo_Id = A.Articulo_Id), ISNULL(X.AxS_Costo_Actual, 0))
+                      ELSE ISNULL(PA.AxPA_Costo, ISNULL(P.Prov_costo, ISNULL(X.AxS_Costo_Actual, 0))) END AS Detalle_Costo_Bruto,
+                 (CASE WHEN @Dias_PVD > 0 THEN ISNULL(B.AxB_Promedio_Diario, 0) * @Dias_PVD ELSE ISNULL(A.Articulo_Rotacion_Maximo, 0) END)
+                   - (ISNULL(B.AxB_Existencia, 0) - ISNULL(B.AxB_Comprometido, 0)
+                      + ISNULL((SELECT SUM(T.Cola_Cantidad) FROM Inv_Cola_Transito T WHERE T.Emp_Id = @Emp_Id AND T.Suc_Id = @Suc_Id AND T.Bodega_Id = @Bodega_Id
+                                AND T.Articulo_Id = A.Articulo_Id), 0)) AS Falta
+          FROM Articulo_x_Sucursal X
+          INNER JOIN Articulo A ON A.Emp_Id = X.Emp_Id AND A.Articulo_Id = X.Articulo_Id
+          LEFT JOIN Articulo_X_Bodega B ON B.Emp_Id = X.Emp_Id AND B.Suc_Id = X.Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = X.Articulo_Id
+          LEFT JOIN Articulo_x_Proveedor_Agencia PA ON PA.Emp_Id = A.Emp_Id AND PA.Articulo_Id = A.Articulo_Id AND PA.Prov_Id = @Prov_Id AND PA.Agencia_Id = @Agencia_Id
+          LEFT JOIN Articulo_x_Proveedor P ON P.Emp_Id = A.Emp_Id AND P.Articulo_Id = A.Articulo_Id AND P.Prov_Id = @Prov_Id
+          WHERE X.Emp_Id = @Emp_Id AND X.Suc_Id = @Suc_Id AND ISNULL(A.Articulo_Activo, 1) = 1
+            AND (@Casas = '' OR A.Casa_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Casas, ',') WHERE value <> ''))
+            AND (@Departamentos = '' OR A.Depto_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Departamentos, ',') WHERE value <> ''))
+            AND (@Tipo_Articulo = 0 OR A.Tipo_Articulo_Id = @Tipo_Articulo)
+            AND (@Prov_Id = 0 OR PA.Prov_Id IS NOT NULL OR P.Prov_Id IS NOT NULL)) R
+    WHERE R.Falta > 0
+    ORDER BY R.Articulo_ID
+END
+GO
+-- Com_Sugerido_Sucursal_OrdenExterior: the same suggestion for a foreign purchase order (TOrdenExterior).
+CREATE PROCEDURE dbo.Com_Sugerido_Sucursal_OrdenExterior @Emp_Id int, @Tipo_Orden int, @Casas varchar(max), @Suc_Id int, @Bodega_Id int, @Cedi_Id int,
+    @Prov_Id int, @Agencia_Id int, @Dias_PVD int, @Tipo_Sugerido int, @Incluye_Demanda bit, @Incluye_Pedido_Esp bit, @Bonificacion_Cubre bit AS
+BEGIN
+    SET NOCOUNT ON;
+    EXEC dbo.Com_Sugerido_Sucursal @Emp_Id, @Tipo_Orden, @Casas, @Suc_Id, @Bodega_Id, @Cedi_Id, @Prov_Id, @Agencia_Id, @Dias_PVD, @Tipo_Sugerido,
+        @Incluye_Pedido_Esp, @Incluye_Demanda, @Bonificacion_Cubre, 0, ''
+END
+GO
+-- INV_Despacho_PickingList: prepares a branch's applied order at its distribution centre (TPedido): a dispatch
+-- (next sub-order) with the order's lines to pick, and the order marked PR by the preparing user.
+CREATE PROCEDURE dbo.INV_Despacho_PickingList @Emp_Id int, @Cedi_Id int, @Suc_Id int, @Pedido_Id int, @Usuario_Id int, @Transporte bit AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @SubPedido_Id bigint
+    DECLARE @Bodega_Cedi int
+    IF NOT EXISTS (SELECT 1 FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND Pedido_Estado = 'AP')
+        RETURN;
+    SELECT @Bodega_Cedi = Bodega_Cedi FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    SELECT @SubPedido_Id = ISNULL(MAX(SubPedido_Id), 0) + 1 FROM Inv_Despacho_Encabezado
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    INSERT INTO Inv_Despacho_Encabezado (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Bodega_CEDI, Desp_Tipo, Desp_Subtotal, Desp_Descuento, Desp_Impuesto,
+        Desp_Total, Desp_Comentario, Desp_Estado, Desp_Original_Lineas, Desp_Original_Cantidad, Desp_Despachado_Lineas, Desp_Despachado_Cantidad,
+        Desp_Fecha_Prepara, Desp_Usuario_Prepara, Desp_Impreso)
+    SELECT @Emp_Id, @Cedi_Id, @Suc_Id, @Pedido_Id, @SubPedido_Id, @Bodega_Cedi, 1, SUM(Detalle_Cantidad * ISNULL(Detalle_Costo_Bruto, 0)),
+        SUM(Detalle_Cantidad * ISNULL(Detalle_Descuento, 0)), SUM(Detalle_Cantidad * ISNULL(Detalle_Impuesto, 0)), SUM(Detalle_Cantidad * ISNULL(Detalle_Costo_Neto, 0)),
+        'Picking list', 'PR', COUNT(*), SUM(Detalle_Cantidad), 0, 0, GETDATE(), @Usuario_Id, 0
+    FROM Pedido_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    INSERT INTO Inv_Despacho_Detalle (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Cantidad_Pedida,
+        Detalle_Cantidad_Auditada, Detalle_Costo_Bruto_Ped, Detalle_Descuento_Ped, Detalle_Impuesto_Ped, Detalle_Costo_Neto_Ped, Detalle_Estado)
+    SELECT @Emp_Id, @Cedi_Id, @Suc_Id, @Pedido_Id, @SubPedido_Id, Detalle_Id, Articulo_Id, GETDATE(), 0, Detalle_Cantidad, 0, Detalle_Costo_Bruto, Detalle_Descuento,
+        Detalle_Impuesto, Detalle_Costo_Neto, 'PR'
+    FROM Pedido_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND Detalle_Cantidad > 0
+    UPDATE Pedido_Detalle SET SubPedido_Id = @SubPedido_Id WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    UPDATE Pedido_Encabezado SET Pedido_Estado = 'PR', Pedido_Fecha_Prepara = GETDATE(), Pedido_Usuario_Prepara = @Usuario_Id, Pedido_Transporte = @Transporte
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+END
+GO
+-- INV_Despacho_PickingList_IMP: the picking list of an order's last dispatch: each article to pick with its
+-- quantity and its positions and stock in the centre's warehouse.
+CREATE PROCEDURE dbo.INV_Despacho_PickingList_IMP @Emp_Id int, @Cedi_Id int, @Suc_Id int, @Pedido_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT E.Emp_Id, E.CEDI_Id, E.Suc_Id, S.Suc_Nombre, E.Pedido_Id, E.SubPedido_Id, E.Bodega_CEDI, E.Desp_Fecha_Prepara, D.Detalle_Id, D.Articulo_Id,
+           A.Articulo_Nombre, A.Articulo_Codigo_Principal, D.Detalle_Cantidad_Pedida AS Cantidad, B.AxB_Posicion_A1, B.AxB_Posicion_A2, B.AxB_Posicion_A3,
+           B.AxB_Existencia AS Existencia
+    FROM Inv_Despacho_Encabezado E
+    INNER JOIN Inv_Despacho_Detalle D ON D.Emp_Id = E.Emp_Id AND D.CEDI_Id = E.CEDI_Id AND D.Suc_Id = E.Suc_Id AND D.Pedido_Id = E.Pedido_Id AND D.SubPedido_Id = E.SubPedido_Id
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Articulo_X_Bodega B ON B.Emp_Id = E.Emp_Id AND B.Suc_Id = E.CEDI_Id AND B.Bodega_Id = E.Bodega_CEDI AND B.Articulo_Id = D.Articulo_Id
+    LEFT JOIN Sucursal S ON S.Emp_Id = E.Emp_Id AND S.Suc_Id = E.Suc_Id
+    WHERE E.Emp_Id = @Emp_Id AND E.CEDI_Id = @Cedi_Id AND E.Suc_Id = @Suc_Id AND E.Pedido_Id = @Pedido_Id
+      AND E.SubPedido_Id = (SELECT MAX(M.SubPedido_Id) FROM Inv_Despacho_Encabezado M WHERE M.Emp_Id = @Emp_Id AND M.CEDI_Id = @Cedi_Id AND M.Suc_Id = @Suc_Id AND M.Pedido_Id = @Pedido_Id)
+    ORDER BY B.AxB_Posicion_A1, D.Articulo_Id
+END
+GO
+-- Inv_Despacho_AsignaPrep: assigns the preparing user to an order's dispatches at the centre and records
+-- the user's last assignment there.
+CREATE PROCEDURE dbo.Inv_Despacho_AsignaPrep @Emp_Id int, @Cedi_Id int, @Suc_Id int, @Pedido_Id int, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Inv_Despacho_Encabezado SET Desp_Usuario_Prepara = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+    DELETE FROM Inv_Despacho_Usuario WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Usuario_Id = @Usuario_Id
+    INSERT INTO Inv_Despacho_Usuario (Emp_Id, CEDI_Id, Usuario_Id, Fecha_Ultima_Actualizacion) VALUES (@Emp_Id, @Cedi_Id, @Usuario_Id, GETDATE())
+END
+GO
+-- INV_Datos_Cola_Picking_List: the lines of a point-of-sale document queued for picking at a printer
+-- (TCola_Picking_Impresor); the document is recorded as taken by that printer.
+CREATE PROCEDURE dbo.INV_Datos_Cola_Picking_List @Emp_Id int, @Suc_Id int, @Caja_Id int, @Pedido_Id bigint, @Impresor_Id int, @Cola_TipoDoc int,
+    @Cola_Origen varchar(10) AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO INV_Cola_Picking_Impresor (Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, Impresor_id, Cola_Fec_Inserta, Cliente_id, Cola_Estado)
+    SELECT Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, @Impresor_Id, GETDATE(), Cliente_id, 0
+    FROM Inv_Cola_Picking
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Caja_id = @Caja_Id AND Pedido_Id = @Pedido_Id AND Cola_TipoDoc = @Cola_TipoDoc AND Cola_Origen = @Cola_Origen;
+    SELECT D.Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, D.Detalle_Cantidad
+    FROM Factura_Detalle D
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Caja_Id = @Caja_Id AND D.TipoDoc_Id = @Cola_TipoDoc AND D.Factura_Id = @Pedido_Id
+    ORDER BY D.Detalle_Id
+END
+GO
+-- INV_Datos_Cola_Picking_List_PreVenta: the same for a pre-sale document (its pre-invoice's lines).
+CREATE PROCEDURE dbo.INV_Datos_Cola_Picking_List_PreVenta @Emp_Id int, @Suc_Id int, @Caja_Id int, @Pedido_Id bigint, @Impresor_Id int, @Cola_TipoDoc int,
+    @Cola_Origen varchar(10) AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO INV_Cola_Picking_Impresor (Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, Impresor_id, Cola_Fec_Inserta, Cliente_id, Cola_Estado)
+    SELECT Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, @Impresor_Id, GETDATE(), Cliente_id, 0
+    FROM Inv_Cola_Picking
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Caja_id = @Caja_Id AND Pedido_Id = @Pedido_Id AND Cola_TipoDoc = @Cola_TipoDoc AND Cola_Origen = @Cola_Origen;
+    SELECT D.Detalle_id AS Detalle_Id, D.Articulo_Id, A.Articulo_Nombre, A.Articulo_Codigo_Principal, D.Detalle_Cantidad
+    FROM PV_Prefactura_Detalle D
+    LEFT JOIN Articulo A ON A.Emp_Id = D.Emp_Id AND A.Articulo_Id = D.Articulo_Id
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_id = @Suc_Id AND D.Prefactura_Id = @Pedido_Id
+    ORDER BY D.Detalle_id
+END
+GO
+-- Inv_Deposito_Envia_Banco: sends a branch's deposit to the bank interface: the deposit is marked with its
+-- interface number.
+CREATE PROCEDURE dbo.Inv_Deposito_Envia_Banco @Emp_Id int, @Suc_Id int, @Deposito_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Deposito_Encabezado SET Interfaz_ID_Deposito = @Deposito_Id
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Deposito_Id = @Deposito_Id AND Interfaz_ID_Deposito IS NULL
+END
+GO
+-- INV_Boleta_Loc_CEDI_Gen_Orden: makes the local purchase order of a delivery from the distribution centre
+-- (TBoletaLocal.CreaOrdenCEDI): an applied order of the branch, from the centre's supplier, with the lines
+-- of the branch's order to the centre; returns its number (Orden_id).
+CREATE PROCEDURE dbo.INV_Boleta_Loc_CEDI_Gen_Orden @Emp_Id int, @Suc_Id int, @Pedido_Id bigint, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Orden_Id bigint
+    DECLARE @Bodega_Id int
+    IF NOT EXISTS (SELECT 1 FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id)
+        RETURN;
+    SELECT @Orden_Id = Orden_Id FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND Orden_Estado <> 'AN'
+    IF @Orden_Id IS NULL
+    BEGIN
+        SELECT @Orden_Id = ISNULL(MAX(Orden_Id), 0) + 1 FROM Orden_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+        SELECT @Bodega_Id = MIN(Bodega_Id) FROM Bodega WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
+        INSERT INTO Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Agencia_Id, Orden_Descuento_Global, Orden_Observacion, Orden_Costo_Bruto,
+            Orden_Descuento, Orden_ProntoPago, Orden_Impuesto, Orden_Gasto, Orden_Bonificacion_Monto, Orden_Costo_Neto, Orden_Estado, Orden_Consignacion,
+            Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Tipo_Transito, Prov_distribuye, Orden_Contador, Pedido_Id)
+        SELECT @Emp_Id, @Suc_Id, @Orden_Id, @Bodega_Id, Prov_Id, Agencia_Id, 0, 'Pedido CEDI ' + CAST(@Pedido_Id AS varchar(20)), Pedido_Costo_Bruto,
+            Pedido_Descuento, 0, Pedido_Impuesto, 0, 0, Pedido_Costo_Neto, 'GU', 0, GETDATE(), @Usuario_Id, 'N', 0, 0, @Pedido_Id
+        FROM Pedido_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
+        INSERT INTO Orden_Local_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Transito, Detalle_Fecha, Detalle_Bulto, Detalle_Factor_Empaque,
+            Detalle_Cantidad, Detalle_Cancelado, Detalle_Recibido, Detalle_Bonifica, Detalle_Factor_Unitario, Detalle_Costo_Bruto, Detalle_Porc_Descuento,
+            Detalle_Descuento, Detalle_Costo_Neto, Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_Gasto, Detalle_Bonificacion_Monto, Detalle_SubTotal_Bruto,
+            Detalle_SubTotal_Neto, Detalle_Total, Detalle_Estado, Detalle_Cantidad_Transito)
+        SELECT @Emp_Id, @Suc_Id, @Orden_Id, Detalle_Id, Articulo_Id, 1, GETDATE(), 0, 1, Detalle_Cantidad, 0, 0, 0, ISNULL(Detalle_Factor_Unitario, 1),
+            Detalle_Costo_Bruto, 0, Detalle_Descuento, Detalle_Costo_Neto, 0, Detalle_Impuesto, 0, 0, Detalle_Cantidad * ISNULL(Detalle_Costo_Bruto, 0),
+            Detalle_Cantidad * ISNULL(Detalle_Costo_Neto, 0), Detalle_Cantidad * ISNULL(Detalle_Costo_Neto, 0), 'GU', 0
+        FROM Pedido_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND Detalle_Cantidad > 0
+        EXEC dbo.Inv_Orden_Local_Aplicar @Emp_Id, @Suc_Id, @Bodega_Id, @Orden_Id, @Usuario_Id
+    END
+    SELECT @Orden_Id AS Orden_id
+END
+GO
+-- Inv_Gen_Boleta_Local_CEDI: rebuilds a local receipt from what the distribution centre dispatched for the
+-- branch's order (TBoletaLocal.RecalculaBoleta): one line per dispatched article (the audited quantity, else
+-- the ordered one) at the order's cost, and the receipt's totals.
+CREATE PROCEDURE dbo.Inv_Gen_Boleta_Local_CEDI @Emp_Id int, @Suc_Id int, @Prov_Id int, @Bodega_Id int, @Boleta_Id int, @Orden_Id bigint, @Pedido_Id bigint AS
+BEGIN
+    SET NOCOUNT ON;
+    DELETE FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Local_Detalle (Emp_Id, Suc_Id, Bodega_Id, Boleta_Id, Detalle_Id, Articulo_Id, Detalle_Art_Nombre, Detalle_Tipo_Linea, Detalle_Fecha,
+        Detalle_Transito, Detalle_Bulto, Detalle_Cantidad_Pedida, Detalle_Cantidad_Entrada, Detalle_Cantidad_Facturada, Detalle_Cantidad_Scaneo, Detalle_Bonificacion,
+        Detalle_Costo_Bruto, Detalle_Porc_Descuento, Detalle_Descuento, Detalle_Costo_Neto, Detalle_Porc_Impuesto, Detalle_Impuesto, Detalle_SubTotal_Bruto,
+        Detalle_SubTotal_Neto, Detalle_Gasto, Detalle_Total, Detalle_Bonificacion_Monto, Detalle_Factor_Unidades)
+    SELECT @Emp_Id, @Suc_Id, @Bodega_Id, @Boleta_Id, ROW_NUMBER() OVER (ORDER BY G.Articulo_Id), G.Articulo_Id, A.Articulo_Nombre, 'N', GETDATE(), 1, 0,
+        G.Pedida, G.Cantidad, G.Cantidad, G.Cantidad, 0, ISNULL(O.Detalle_Costo_Bruto, 0), ISNULL(O.Detalle_Porc_Descuento, 0),
+        G.Cantidad * ISNULL(O.Detalle_Costo_Bruto, 0) * ISNULL(O.Detalle_Porc_Descuento, 0) / 100, ISNULL(O.Detalle_Costo_Neto, 0), ISNULL(O.Detalle_Porc_Impuesto, 0),
+        G.Cantidad * ISNULL(O.Detalle_Costo_Neto, 0) * ISNULL(O.Detalle_Porc_Impuesto, 0) / 100, G.Cantidad * ISNULL(O.Detalle_Costo_Bruto, 0),
+        G.Cantidad * ISNULL(O.Detalle_Costo_Neto, 0), 0, G.Cantidad * ISNULL(O.Detalle_Costo_Neto, 0) * (1 + ISNULL(O.Detalle_Porc_Impuesto, 0) / 100), 0, 1
+    FROM (SELECT Articulo_Id, SUM(Detalle_Cantidad_Pedida) AS Pedida,
+                 SUM(CASE WHEN ISNULL(Detalle_Cantidad_Auditada, 0) > 0 THEN Detalle_Cantidad_Auditada ELSE Detalle_Cantidad_Pedida END) AS Cantidad
+          FROM Inv_Despacho_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id GROUP BY Articulo_Id) G
+    LEFT JOIN Articulo A ON A.Emp_Id = @Emp_Id AND A.Articulo_Id = G.Articulo_Id
+    LEFT JOIN Orden_Local_Detalle O ON O.Emp_Id = @Emp_Id AND O.Suc_Id = @Suc_Id AND O.Orden_Id = @Orden_Id AND O.Articulo_Id = G.Articulo_Id
+        AND O.Detalle_Id = (SELECT MIN(M.Detalle_Id) FROM Orden_Local_Detalle M WHERE M.Emp_Id = @Emp_Id AND M.Suc_Id = @Suc_Id AND M.Orden_Id = @Orden_Id AND M.Articulo_Id = G.Articulo_Id)
+    UPDATE Boleta_Local_Encabezado SET
+        Boleta_Subtotal = ISNULL((SELECT SUM(D.Detalle_SubTotal_Bruto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Descuento = ISNULL((SELECT SUM(D.Detalle_Descuento) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Impuesto = ISNULL((SELECT SUM(D.Detalle_Impuesto) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0),
+        Boleta_Total = ISNULL((SELECT SUM(D.Detalle_Total) FROM Boleta_Local_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Boleta_Id = @Boleta_Id), 0)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+END
+GO
+-- Inv_Reclamos_Aplicar: raises the claims of a received transfer (TReclamo.Insert_Masivo): for each line of
+-- the movement received short, a claim (of the type given, saved GU) from the origin to the destination
+-- branch for the missing quantity; returns the claim number (Reclamo).
+CREATE PROCEDURE dbo.Inv_Reclamos_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Mov_Id int, @Suc_Destino int, @Tipo varchar(10), @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Reclamo int
+    SELECT @Reclamo = ISNULL(MAX(CAST(No_Reclamo AS int)), 0) + 1 FROM Inv_Reclamo WHERE Emp_Id = @Emp_Id
+    INSERT INTO Inv_Reclamo (Emp_Id, No_Reclamo, Detalle_Id, Fecha, Usuario_Crea, Estado, Suc_Id_Origen, Suc_Id_Destino, Tipo, No_Documento, Articulo_Id,
+        Costo_Unitario, Precio_Unitario, Cantidad_Enviada, Cantidad_Recibida, Cantidad_Reclamo, Bodega_Id_Origen, Fecha_Ult_Actualizacion, Dividido)
+    SELECT @Emp_Id, CAST(@Reclamo AS varchar(20)), D.Detalle_Id, GETDATE(), CAST(@Usuario_Id AS varchar(20)), 'GU', @Suc_Id, @Suc_Destino, @Tipo,
+        CAST(@Mov_Id AS varchar(20)), D.Articulo_Id, D.Detalle_Costo_Unitario, D.Detalle_Precio_Unitario, D.Detalle_Cantidad, ISNULL(D.Detalle_Cantidad_Recibida, 0),
+        D.Detalle_Cantidad - ISNULL(D.Detalle_Cantidad_Recibida, 0), @Bodega_Id, GETDATE(), 0
+    FROM Mov_Inventario_Detalle D
+    WHERE D.Emp_Id = @Emp_Id AND D.Suc_Id = @Suc_Id AND D.Bodega_Id = @Bodega_Id AND D.Mov_Id = @Mov_Id AND ISNULL(D.Detalle_Cantidad_Recibida, 0) < D.Detalle_Cantidad;
+    SELECT @Reclamo AS Reclamo
+END
+GO
