@@ -3700,3 +3700,25 @@ BEGIN
     SELECT @Reclamo AS Reclamo
 END
 GO
+-- Functions of 025. FN_Tabla: the items of a comma-separated list, one row each (Id).
+CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT LTRIM(RTRIM(value)) AS Id FROM STRING_SPLIT(@Lista, ',') WHERE LTRIM(RTRIM(value)) <> ''
+)
+GO
+-- FN_Tabla_Emp_Suc_Bod_Doc: a comma-separated list of documents, each company-branch-warehouse-document, as rows.
+CREATE FUNCTION dbo.FN_Tabla_Emp_Suc_Bod_Doc(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT CAST(LEFT(V, P1 - 1) AS int) AS Emp_ID, CAST(SUBSTRING(V, P1 + 1, P2 - P1 - 1) AS int) AS Suc_Id,
+           CAST(SUBSTRING(V, P2 + 1, P3 - P2 - 1) AS int) AS Bod_Id, CAST(SUBSTRING(V, P3 + 1, 50) AS bigint) AS Doc_Id
+    FROM (SELECT V, P1, P2, CHARINDEX('-', V, P2 + 1) AS P3
+          FROM (SELECT V, P1, CHARINDEX('-', V, P1 + 1) AS P2
+                FROM (SELECT LTRIM(RTRIM(value)) AS V, CHARINDEX('-', value) AS P1 FROM STRING_SPLIT(@Lista, ',') WHERE LTRIM(RTRIM(value)) <> '') A) B) C
+    WHERE P1 > 0 AND P2 > 0 AND P3 > 0
+)
+GO
+-- Obtener_Existencia_Lote: the stock of a lot of an article in a warehouse.
+CREATE FUNCTION dbo.Obtener_Existencia_Lote(@Emp_Id int, @Suc_Id int, @Bodega_Id int, @Articulo_Id varchar(50), @Lote_Numero varchar(50)) RETURNS float AS
+BEGIN
+    RETURN (SELECT ISNULL(SUM(AxL_Existencia), 0) FROM Articulo_x_Bodega_x_Lote
+            WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Articulo_Id = @Articulo_Id AND Lote_Numero = @Lote_Numero)
+END
+GO
