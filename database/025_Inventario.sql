@@ -689,7 +689,7 @@ CREATE TABLE Boleta_Local_Fact_Det (
     Suc_Id int NULL,
     Bodega_Id int NULL,
     Boleta_Id int NULL,
-    Factura_Id bigint NULL,
+    Factura_Id varchar(50) NULL,
     Prov_Id int NULL,
     Agencia_Id int NULL
 )
@@ -708,7 +708,7 @@ CREATE TABLE Boleta_Local_Fact_Enc (
     Suc_Id int NULL,
     Bodega_Id int NULL,
     Boleta_Id int NULL,
-    Factura_Id bigint NULL,
+    Factura_Id varchar(50) NULL,
     Prov_Id int NULL,
     Agencia_Id int NULL,
     Factura_Fecha datetime NULL,
@@ -755,7 +755,7 @@ CREATE TABLE Boleta_Local_Fact_Enc (
 GO
 -- Boleta_Local_Factura: first read at TBoletaExterior.3.vb.
 CREATE TABLE Boleta_Local_Factura (
-    Detalle_Num_Factura varchar(200) NULL,
+    Detalle_Num_Factura varchar(50) NULL,
     Emp_Id int NULL,
     Suc_Id int NULL,
     Bodega_Id int NULL,
@@ -1615,7 +1615,7 @@ GO
 CREATE TABLE Inv_Cola_Picking (
     Caja_id int NULL,
     Cola_TipoDoc int NULL,
-    Cola_Origen varchar(50) NULL,
+    Cola_Origen int NULL,
     Cliente_id bigint NULL,
     Pedido_Id bigint NULL,
     Emp_Id int NULL,
@@ -1635,7 +1635,7 @@ CREATE TABLE Inv_Cola_Picking_Impresor (
     Suc_Id int NULL,
     Caja_id int NULL,
     Cola_TipoDoc int NULL,
-    Cola_Origen varchar(50) NULL,
+    Cola_Origen int NULL,
     Pedido_Id bigint NULL,
     SubPedido_id bigint NULL,
     Impresor_id int NULL,
@@ -1936,7 +1936,7 @@ CREATE TABLE Inv_Entrada_Diferencia (
     Detalle_Devolucion float NULL,
     Detalle_Dif_Costo float NULL,
     Tipo_Id varchar(10) NULL,
-    Factura_Numero bigint NULL,
+    Factura_Numero varchar(50) NULL,
     Agencia_Id int NULL,
     Boleta_Bonificacion float NULL,
     Boleta_Impuesto_Bonifica float NULL,
@@ -2747,6 +2747,95 @@ CREATE TABLE Unidad (
     Unidad_Fec_Actualizacion datetime NULL
 )
 GO
+-- Boleta_Local_Detalle_Desc_Hist: the applied receipts' line discounts, as boleta_local_detalle_Desc.
+CREATE TABLE Boleta_Local_Detalle_Desc_Hist (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Boleta_Id bigint NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    DefDesc_Id int NULL,
+    Detalle_Porcentaje float NULL,
+    Detalle_Monto float NULL
+)
+GO
+-- Boleta_Local_Detalle_Imp_Hist: the applied receipts' line taxes, as Boleta_Local_Detalle_Imp.
+CREATE TABLE Boleta_Local_Detalle_Imp_Hist (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Boleta_Id bigint NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Impuesto_Id int NULL,
+    Detalle_CostoConDesc float NULL,
+    Detalle_Impuesto_Porc float NULL,
+    Detalle_Impuesto_Monto float NULL,
+    Detalle_Impuesto_Monto_Bonifica float NULL
+)
+GO
+-- INV_Entrada_Diferencia_Hist: the differences of applied receipts, as Inv_Entrada_Diferencia.
+CREATE TABLE INV_Entrada_Diferencia_Hist (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Bodega_Id int NULL,
+    Orden_Id int NULL,
+    Boleta_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Boleta_Art_Nombre varchar(200) NULL,
+    Prov_Id int NULL,
+    Orden_Cantidad float NULL,
+    Orden_Costo_Neto float NULL,
+    Factura_Cantidad float NULL,
+    Boleta_Cantidad float NULL,
+    Boleta_Costo_Neto float NULL,
+    Detalle_Nota float NULL,
+    Boleta_Scaneo float NULL,
+    Detalle_Faltante float NULL,
+    Detalle_Devolucion float NULL,
+    Detalle_Dif_Costo float NULL,
+    Tipo_Id varchar(10) NULL,
+    Factura_Numero varchar(50) NULL,
+    Agencia_Id int NULL,
+    Boleta_Bonificacion float NULL,
+    Boleta_Impuesto_Bonifica float NULL,
+    Boleta_Costo_Bruto float NULL,
+    Boleta_Descuento float NULL,
+    Boleta_Bonifica_CalcIV float NULL,
+    Detalle_Dif_Bonif_Monto float NULL
+)
+GO
+-- Factura_Detalle_Lote: the lots of invoice lines, as Ticket_Detalle_Lote.
+CREATE TABLE Factura_Detalle_Lote (
+    Emp_id int NULL,
+    TipoDoc_id int NULL,
+    Suc_id int NULL,
+    Caja_id int NULL,
+    Factura_id bigint NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Lote_Numero varchar(200) NULL,
+    Lote_Cantidad float NULL,
+    Lote_Vence int NULL,
+    Lote_Fecha_Vencimiento datetime NULL
+)
+GO
+-- Factura_Detalle_Servicio_Impuesto: the taxes of invoice service lines, as Ticket_Detalle_Servicio_Impuesto.
+CREATE TABLE Factura_Detalle_Servicio_Impuesto (
+    Emp_Id int NULL,
+    TipoDoc_id int NULL,
+    Suc_Id int NULL,
+    Caja_Id int NULL,
+    Factura_Id bigint NULL,
+    Servicio_id int NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL
+)
+GO
 -- Procedures of 025. Stock lives in Articulo_X_Bodega (AxB_Existencia), costs in Articulo_x_Sucursal;
 -- every stock change of a document is kept in INV_Cola_Existencias_Histo (the movement rows: the
 -- article's purchases read them by Documento_Tipo), and goods on order in Inv_Cola_Transito (a signed
@@ -2799,7 +2888,8 @@ GO
 -- weighted average of the stock held and the receipt's net cost, and the last cost the receipt's;
 -- the movement rows are written (LOC); the order's lines count what was received and, unless the
 -- transit is kept, the received quantity leaves the transit; an order received in full becomes RE.
--- The receipt goes to the history tables as AP, where applied receipts are read.
+-- The receipt (lines, discounts, taxes, differences) goes to the history tables as AP, where applied
+-- receipts are read.
 CREATE PROCEDURE dbo.Inv_Boleta_Local_Aplicar @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Boleta_Id bigint, @Orden_Id bigint,
     @Prov_Id int, @Agencia_Id int, @Usuario_Id int, @Mantener_Transito bit = 0 AS
 BEGIN
@@ -2897,6 +2987,15 @@ BEGIN
         Detalle_Auditado, Detalle_Bonifica_AfectaCosto, Detalle_Costo_Bruto_Orden, Detalle_Descuento_Orden, Detalle_Impuesto_Orden, Detalle_Impuesto_Bonifica,
         Detalle_Pronto_Pago, Detalle_Porc_Pronto_Pago, Detalle_Costo_Neto_Dolar, Detalle_Ultimo_Costo_Inv_Dolar
     FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Local_Detalle_Desc_Hist SELECT * FROM boleta_local_detalle_Desc
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO Boleta_Local_Detalle_Imp_Hist SELECT * FROM Boleta_Local_Detalle_Imp
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    INSERT INTO INV_Entrada_Diferencia_Hist SELECT * FROM Inv_Entrada_Diferencia
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'LOCAL'
+    DELETE FROM boleta_local_detalle_Desc WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Boleta_Local_Detalle_Imp WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    DELETE FROM Inv_Entrada_Diferencia WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id AND Tipo_Id = 'LOCAL'
     DELETE FROM Boleta_Local_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
     DELETE FROM Boleta_Local_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
 END
@@ -3579,7 +3678,7 @@ GO
 -- INV_Datos_Cola_Picking_List: the lines of a point-of-sale document queued for picking at a printer
 -- (TCola_Picking_Impresor); the document is recorded as taken by that printer.
 CREATE PROCEDURE dbo.INV_Datos_Cola_Picking_List @Emp_Id int, @Suc_Id int, @Caja_Id int, @Pedido_Id bigint, @Impresor_Id int, @Cola_TipoDoc int,
-    @Cola_Origen varchar(10) AS
+    @Cola_Origen int AS
 BEGIN
     SET NOCOUNT ON;
     INSERT INTO INV_Cola_Picking_Impresor (Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, Impresor_id, Cola_Fec_Inserta, Cliente_id, Cola_Estado)
@@ -3595,7 +3694,7 @@ END
 GO
 -- INV_Datos_Cola_Picking_List_PreVenta: the same for a pre-sale document (its pre-invoice's lines).
 CREATE PROCEDURE dbo.INV_Datos_Cola_Picking_List_PreVenta @Emp_Id int, @Suc_Id int, @Caja_Id int, @Pedido_Id bigint, @Impresor_Id int, @Cola_TipoDoc int,
-    @Cola_Origen varchar(10) AS
+    @Cola_Origen int AS
 BEGIN
     SET NOCOUNT ON;
     INSERT INTO INV_Cola_Picking_Impresor (Emp_Id, Cedi_Id, Suc_Id, Caja_id, Cola_TipoDoc, Cola_Origen, Pedido_Id, Impresor_id, Cola_Fec_Inserta, Cliente_id, Cola_Estado)
