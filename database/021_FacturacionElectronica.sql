@@ -47,6 +47,52 @@ CREATE TABLE Factura_Encabezado (
     Factura_Folio_Electronico varchar(50) NOT NULL DEFAULT '',
     Factura_Clave_Numerica varchar(50) NOT NULL DEFAULT '',
     Factura_FE_IdOrigen bigint NULL,
+    Bodega_Id int NULL,
+    Cierre_id int NULL,
+    Factura_AcumMonedero int NULL,
+    Factura_Articulos float NULL,
+    Factura_Cedi bit NULL,
+    Factura_Costo float NULL,
+    Factura_Costo_Dolar float NULL,
+    Factura_Descuento float NULL,
+    Factura_Descuento_FP float NULL,
+    Factura_Descuento_Tarjeta_FP float NULL,
+    Factura_Estado varchar(200) NULL,
+    Factura_Exento float NULL,
+    Factura_Exento_Bruto float NULL,
+    Factura_Exonera_Porcentaje float NULL,
+    Factura_FP_Cheque float NULL,
+    Factura_FP_Cupon float NULL,
+    Factura_FP_Efectivo float NULL,
+    Factura_FP_Monedero float NULL,
+    Factura_FP_NotaCredito float NULL,
+    Factura_FP_Puntos money NULL,
+    Factura_FP_Tarjeta float NULL,
+    Factura_Gasto float NULL,
+    Factura_Gravado float NULL,
+    Factura_Gravado_Bruto float NULL,
+    Factura_Impuesto float NULL,
+    Factura_Numero bigint NULL,
+    Factura_OnLine bit NULL,
+    Factura_Porc_Desc_Global float NULL,
+    Factura_Puntos money NULL,
+    Factura_Redondeo float NULL,
+    Factura_Saldo float NULL,
+    Factura_Servicios float NULL,
+    Factura_Subtotal float NULL,
+    Factura_Total float NULL,
+    Factura_Total_Sin_Redondeo float NULL,
+    Identificacion_Direccion varchar(200) NULL,
+    Identificacion_Nombre varchar(200) NULL,
+    MonederoTarj_id varchar(200) NULL,
+    Operacion_id int NULL,
+    PreFactura_id bigint NULL,
+    Resolucion_id varchar(200) NULL,
+    Serie_id varchar(200) NULL,
+    SubDoc_id int NULL,
+    Tipo_Id int NULL,
+    Usuario_Id int NULL,
+    Vendedor_Id int NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id)
 )
 GO
@@ -79,6 +125,21 @@ CREATE TABLE Factura_Detalle (
     Detalle_Descuento_Monto float NULL,
     Detalle_Impuesto_Monto float NULL,
     Detalle_Impuesto_Porc float NULL,
+    Bodega_Id int NULL,
+    Detalle_AcumMonedero int NULL,
+    Detalle_Costo_Unitario float NULL,
+    Detalle_Costo_Unitario_Dolar money NULL,
+    Detalle_Descuento_Porc float NULL,
+    Detalle_Fecha datetime NULL,
+    Detalle_Gasto_Monto float NULL,
+    Detalle_Peso_Total float NULL,
+    Detalle_PorcMonedero int NULL,
+    Detalle_Puntaje float NULL,
+    Detalle_Regalo bit NULL,
+    Detalle_Saldo float NULL,
+    Detalle_Tipo_Cambio money NULL,
+    Detalle_Total float NULL,
+    Detalle_Unidad_Simbolo varchar(200) NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id)
 )
 GO
@@ -94,6 +155,8 @@ CREATE TABLE Ticket_Detalle_Impuestos (
     Impuesto_Porc float NULL,
     Impuesto_Porc_Original float NULL,
     Impuesto_Porc_Exoneracion float NOT NULL DEFAULT 0,
+    Impuesto_Cant float NULL,
+    Impuesto_Precio money NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id, Impuesto_Id)
 )
 GO
@@ -129,6 +192,7 @@ CREATE TABLE Ticket_Detalle_Servicio (
     Detalle_Monto float NULL,
     Detalle_Total float NULL,
     Detalle_Impuesto float NULL,
+    Detalle_Saldo float NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Servicio_Id)
 )
 GO
@@ -179,6 +243,8 @@ CREATE TABLE Factura_Devolucion (
     Suc_Factura int NOT NULL,
     Caja_Factura int NOT NULL,
     Factura_Id bigint NOT NULL,
+    Factura_Folio_Electronico varchar(200) NULL,
+    Factura_SubDoc_Tipo_Consecutivo int NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Devolucion_Id, TipoDoc_Factura, Suc_Factura, Caja_Factura, Factura_Id)
 )
 GO

@@ -760,7 +760,7 @@ CREATE TABLE Boleta_Local_Factura (
     Suc_Id int NULL,
     Bodega_Id int NULL,
     Boleta_Id int NULL,
-    Factura_Numero bigint NULL,
+    Factura_Numero varchar(50) NULL,
     Prov_Id int NULL,
     Agencia_Id int NULL
 )
@@ -3819,5 +3819,13 @@ CREATE FUNCTION dbo.Obtener_Existencia_Lote(@Emp_Id int, @Suc_Id int, @Bodega_Id
 BEGIN
     RETURN (SELECT ISNULL(SUM(AxL_Existencia), 0) FROM Articulo_x_Bodega_x_Lote
             WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Articulo_Id = @Articulo_Id AND Lote_Numero = @Lote_Numero)
+END
+GO
+-- Obtener_Vales: what a branch still owes its customers of an article: the quantity of its sold lines pending
+-- delivery (a physical count shows it beside the stock).
+CREATE FUNCTION dbo.Obtener_Vales(@Emp_Id int, @Suc_Id int, @Articulo_Id varchar(50)) RETURNS float AS
+BEGIN
+    RETURN (SELECT SUM(ISNULL(Detalle_Cantidad, 0) - ISNULL(Detalle_Entregado, 0)) FROM Factura_Detalle_Pendiente_Entrega
+            WHERE Emp_id = @Emp_Id AND Suc_id = @Suc_Id AND Articulo_Id = @Articulo_Id)
 END
 GO
