@@ -144,6 +144,7 @@ CREATE TABLE Articulo (
     Articulo_Variable bit NOT NULL DEFAULT 0,
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
+    Articulo_Distribucion_CEDI bit NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
