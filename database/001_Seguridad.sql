@@ -1,6 +1,7 @@
 -- Seguridad tables (004_WELVAVEXSeguridad, 015 TSeguridad*, 003 TParametrosSeguridad, 011 TLicencia),
 -- read from the columns the code selects, inserts and updates. SQL Server script; one statement per batch.
 CREATE TABLE Seg_Usuario (
+    Nivel1_id int NULL,
     Usuario_Id int NOT NULL PRIMARY KEY,
     Rol_Id int NULL,
     Usuario_Nombre varchar(100) NULL,
@@ -62,6 +63,7 @@ GO
 CREATE TABLE Seg_Usuario_x_Rol (
     Usuario_Id int NOT NULL,
     Rol_Id int NOT NULL,
+    Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Usuario_Id, Rol_Id)
 )
 GO
@@ -146,6 +148,7 @@ CREATE TABLE Seg_Menu (
     Menu_Imagen_Grupo varchar(255) NULL,
     Menu_CSS varchar(100) NULL,
     Menu_Fec_Actualizacion datetime NULL,
+    BD_Id int NULL,
     PRIMARY KEY (Modulo_Id, Menu_Id)
 )
 GO
@@ -303,6 +306,7 @@ CREATE TABLE Seg_Sucursal_x_Rol (
 )
 GO
 CREATE TABLE Seg_Sucursal_x_Usuario (
+    Articulo_Activo_Venta bit NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Usuario_Id int NOT NULL,
@@ -343,6 +347,7 @@ CREATE TABLE Seg_Horario_Detalle (
 )
 GO
 CREATE TABLE Seg_Horario_x_Usuario (
+    Nivel1_id int NULL,
     Horario_Id int NOT NULL,
     Usuario_Id int NOT NULL,
     HxU_Fec_Actualizacion datetime NULL,
@@ -427,7 +432,8 @@ GO
 CREATE TABLE Bit_Tabla_Borrar (
     Tabla_Nombre varchar(100) NULL,
     Consecutivo bigint NULL,
-    Tabla_Fec_Borra datetime NULL
+    Tabla_Fec_Borra datetime NULL,
+    Bit_Id int NULL
 )
 GO
 CREATE TABLE Sucursal_OffLine (
@@ -536,14 +542,34 @@ CREATE TABLE LDLIC_Licencia (
 )
 GO
 CREATE TABLE Empresa (
+    Emp_Numero_Acceso_FE int NULL,
+    Emp_Facebook varchar(255) NULL,
+    Emp_Youtube varchar(255) NULL,
+    Emp_Instagram varchar(255) NULL,
+    Emp_Twitter varchar(255) NULL,
+    Emp_Pinterest varchar(255) NULL,
     Emp_Id int NOT NULL PRIMARY KEY,
-    Emp_Nombre varchar(100) NULL
+    Emp_Nombre varchar(100) NULL,
+    Emp_Actividad_Economica varchar(255) NULL,
+    Emp_Codigo_Establecimiento_MH varchar(255) NULL,
+    Emp_Tipo_Establecimiento varchar(255) NULL,
+    Nivel1_Id int NULL,
+    Nivel2_Id int NULL
 )
 GO
 CREATE TABLE Cadena (
     Emp_Id int NOT NULL,
     Cadena_Id int NOT NULL,
     Cadena_Nombre varchar(100) NULL,
+    Cadena_Cuenta_Conta_Nombre_Red varchar(255) NULL,
+    Cadena_Cuenta_Conta_Red varchar(255) NULL,
+    Cadena_Descripcion_Apartados varchar(255) NULL,
+    Cadena_Descripcion_Movimientos varchar(255) NULL,
+    Cadena_Descripcion_Ventas varchar(255) NULL,
+    Cadena_Tipo_Asiento_Apartados varchar(255) NULL,
+    Cadena_Tipo_Asiento_Movimientos varchar(255) NULL,
+    Cadena_Tipo_Asiento_Ventas varchar(255) NULL,
+    Cadena_UtilizaCentroCosto bit NULL,
     PRIMARY KEY (Emp_Id, Cadena_Id)
 )
 GO
@@ -551,6 +577,8 @@ CREATE TABLE Nivel1 (
     Emp_Id int NOT NULL,
     Nivel1_Id int NOT NULL,
     Nivel1_Nombre varchar(100) NULL,
+    Nivel1_Email varchar(255) NULL,
+    Nivel1_Notificar bit NULL,
     PRIMARY KEY (Emp_Id, Nivel1_Id)
 )
 GO
@@ -559,6 +587,8 @@ CREATE TABLE Nivel2 (
     Nivel1_Id int NOT NULL,
     Nivel2_Id int NOT NULL,
     Nivel2_Nombre varchar(100) NULL,
+    Nivel2_Email varchar(255) NULL,
+    Nivel2_Notificar bit NULL,
     PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id)
 )
 GO
@@ -568,6 +598,8 @@ CREATE TABLE Nivel3 (
     Nivel2_Id int NOT NULL,
     Nivel3_Id int NOT NULL,
     Nivel3_Nombre varchar(100) NULL,
+    Nivel3_Email varchar(255) NULL,
+    Nivel3_Notificar bit NULL,
     PRIMARY KEY (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id)
 )
 GO
@@ -586,6 +618,13 @@ CREATE TABLE Tipo_Sucursal (
 )
 GO
 CREATE TABLE Sucursal (
+    IdSucursal int NULL,
+    IdEmisor int NULL,
+    IdOrigen varchar(255) NULL,
+    NoSucursalOrigen varchar(255) NULL,
+    Descripcion varchar(255) NULL,
+    NoSucursalHacienda int NULL,
+    Fec_Actualizacion datetime NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Suc_Nombre varchar(100) NULL,

@@ -116,19 +116,22 @@ CREATE TABLE Proveedor_Agencia (
 GO
 -- Articulo_x_Proveedor_Agencia: an article's cost at a supplier agency.
 CREATE TABLE Articulo_x_Proveedor_Agencia (
+    AxPA_Impuesto_Especifico float NULL,
+    AxPA_Monto_Estiba float NULL,
+    Cotizacion_Cliente varchar(255) NULL,
     Emp_Id int NOT NULL,
     Articulo_Id varchar(50) NOT NULL,
     Prov_Id int NOT NULL,
     Agencia_Id int NOT NULL,
     AxPA_Costo float NULL,
-    AxPA_Parte varchar(50) NULL,
     AxPA_Bonificacion_Monto float NULL,
-    AxPA_Impuesto_Especifico float NULL,
-    AxPA_Monto_Estiba float NULL,
-    AxPA_Desc_Financiero float NULL,
-    AxPA_Desc_Comercial float NULL,
-    AxPA_Factor_Empaque float NULL,
+    AxPA_Desc_Comercial int NULL,
+    AxPA_Desc_Financiero int NULL,
     AxPA_Disponible bit NULL,
+    AxPA_Factor_Empaque float NULL,
+    AxPA_Fec_Actualizacion datetime NULL,
+    AxPA_Parte varchar(255) NULL,
+    AxPA_Precio_Maximo decimal(18,4) NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id)
 )
 GO
@@ -139,6 +142,8 @@ CREATE TABLE Prov_Def_Descuentos (
     DefDesc_Id int NOT NULL,
     DefDesc_Nombre varchar(100) NULL,
     DefDesc_Aplica_Fecha bit NULL,
+    DefDesc_Aplica_Precio bit NULL,
+    DefDesc_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, DefDesc_Id)
 )
 GO
@@ -152,7 +157,22 @@ CREATE TABLE Articulo_Prov_Agencia_Descuento (
     DefDesc_Id int NOT NULL,
     Detalle_Porcentaje float NULL,
     Detalle_Fecha_Inicial varchar(8) NULL,
-    Detalle_Fecha_Final varchar(8) NULL
+    Detalle_Fecha_Final varchar(8) NULL,
+    Detalle_Fec_Actualizacion datetime NULL
+)
+GO
+-- Counters and functions (issue 33)
+-- EsquemaEmail: the mail templates, one row per section and position of a mail type (TSugerido.EnviarEmail,
+-- 025 TOrdenLocal/TOrdenExterior, 020 TEnvioCorreo.Genera_HTML, 027 TGeneral through ufn_EsquemaEmail).
+CREATE TABLE EsquemaEmail (
+    Email_Tipo int NOT NULL,
+    Email_Seccion int NOT NULL,
+    Email_Posicion int NOT NULL,
+    Email_Html varchar(max) NULL,
+    Email_Etiquetas varchar(500) NULL,
+    Email_Cambiar_Posicion bit NULL,
+    Email_Parametros int NULL,
+    PRIMARY KEY (Email_Tipo, Email_Seccion, Email_Posicion)
 )
 GO
 -- Tables first read by 008 (suggestion, purchase centre, negotiation, catalogues it joins).
@@ -247,16 +267,6 @@ CREATE TABLE CentroCompras_Encabezado (
     CC_Fec_Actualizacion datetime NULL
 )
 GO
--- EsquemaEmail: first read at TSugerido.8.vb.
-CREATE TABLE EsquemaEmail (
-    Email_Seccion int NULL,
-    Email_Html varchar(200) NULL,
-    Email_Etiquetas varchar(200) NULL,
-    Email_Tipo int NULL,
-    Email_Posicion varchar(200) NULL,
-    Email_Parametros varchar(200) NULL
-)
-GO
 -- Impuesto_Articulo: first read at TSugerido.6.vb.
 CREATE TABLE Impuesto_Articulo (
     Emp_id int NULL,
@@ -285,7 +295,11 @@ CREATE TABLE Impuesto_Sucursal (
     Articulo_Decimales varchar(200) NULL,
     Articulo_Id int NULL,
     Articulo_Nombre varchar(200) NULL,
-    Sugerido_Id int NULL
+    Sugerido_Id int NULL,
+    TipoDoc_id smallint NULL,
+    Caja_id smallint NULL,
+    Factura_id int NULL,
+    Total float NULL
 )
 GO
 -- Inv_Cola_SugeridoDistribuido: first read at TSugerido.4.vb.

@@ -52,6 +52,9 @@ GO
 -- Inv_Cola_Comprometido: the committed-stock queue TColaComprometido.Insert (and the invoicing,
 -- express and CEDI parts) write to: one signed quantity of an article per source document.
 CREATE TABLE Inv_Cola_Comprometido (
+    Detalle_Pedido varchar(255) NULL,
+    Orden_Id int NULL,
+    CC_Id int NULL,
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Bodega_Id int NOT NULL,
@@ -60,6 +63,23 @@ CREATE TABLE Inv_Cola_Comprometido (
     Cola_Cantidad float NOT NULL,
     Documento_Tipo varchar(10) NULL,
     Documento_Id bigint NULL
+)
+GO
+-- Counters and functions (issue 33)
+-- A comma list of article codes as rows (TMovimiento.ValidaExcelMasivo).
+CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT CAST(value AS varchar(50)) AS Id FROM STRING_SPLIT(@Lista, ',') WHERE value <> ''
+)
+GO
+-- The "Emp,Suc,Bod,Doc|..." list of sales documents (TNotaCreditoEncabezado) as rows.
+CREATE FUNCTION dbo.FN_Tabla_Emp_Suc_Bod_Doc(@Lista varchar(max)) RETURNS TABLE AS RETURN (
+    SELECT CAST(LEFT(V, P1 - 1) AS int) AS Emp_Id,
+           CAST(SUBSTRING(V, P1 + 1, P2 - P1 - 1) AS int) AS Suc_Id,
+           CAST(SUBSTRING(V, P2 + 1, P3 - P2 - 1) AS int) AS Bod_Id,
+           CAST(SUBSTRING(V, P3 + 1, 20) AS bigint) AS Doc_Id
+    FROM (SELECT V, P1, P2, CHARINDEX(',', V, P2 + 1) AS P3
+          FROM (SELECT V, P1, CHARINDEX(',', V, P1 + 1) AS P2
+                FROM (SELECT value AS V, CHARINDEX(',', value) AS P1 FROM STRING_SPLIT(@Lista, '|') WHERE value <> '') A) B) C
 )
 GO
 -- Tables first read by 025 (movements, receipts, orders, costing, counts, deposits, picking, guides),
@@ -808,206 +828,6 @@ CREATE TABLE Boleta_Local_Factura_Gasto (
     Factura_tipo_id int NULL
 )
 GO
--- Caja_Cierre: first read at TDepositoRetiro.vb.
-CREATE TABLE Caja_Cierre (
-    Usuario_id int NULL,
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Caja_id int NULL,
-    Cierre_id int NULL,
-    Cierre_FP_Efectivo varchar(200) NULL,
-    Cierre_FP_Tarjeta varchar(200) NULL,
-    Cierre_FP_Cheque varchar(200) NULL,
-    Cierre_Recibo_CxC varchar(200) NULL,
-    Operacion_id int NULL,
-    TipoDoc_id int NULL,
-    SubDoc_id int NULL,
-    Factura_Articulos float NULL,
-    Factura_Exento float NULL,
-    Factura_Impuesto float NULL,
-    Factura_Servicio_Exento varchar(200) NULL,
-    Factura_Servicio_Gravado varchar(200) NULL,
-    Factura_Total float NULL,
-    Cierre_Fecha_Apertura datetime NULL,
-    Cierre_Fecha_Cierre datetime NULL,
-    Cierre_Estado varchar(200) NULL,
-    Cierre_Monto_Apertura_Efect float NULL,
-    Cierre_Monto_Apertura_Art float NULL,
-    Cierre_Retiro_Monto_Apertura float NULL,
-    Cierre_En_Local varchar(200) NULL,
-    Cierre_FP_Cupon varchar(200) NULL,
-    Cierre_FP_Monedero varchar(200) NULL,
-    Cierre_FP_NotaCredito varchar(200) NULL,
-    Cierre_FP_Puntos varchar(200) NULL,
-    Cierre_FP_CoPago varchar(200) NULL,
-    Cierre_Ret_Efectivo varchar(200) NULL,
-    Cierre_Ret_Tarjeta varchar(200) NULL,
-    Cierre_Ret_Cheque varchar(200) NULL,
-    Cierre_Ret_Cupon varchar(200) NULL,
-    Cierre_Ret_Monedero varchar(200) NULL,
-    Cierre_Ret_NotaCredito varchar(200) NULL,
-    Cierre_Devoluciones varchar(200) NULL,
-    Cierre_Devoluciones_Credito varchar(200) NULL,
-    Cierre_Devoluciones_Efectivo varchar(200) NULL,
-    Cierre_Deposito varchar(200) NULL,
-    Cierre_Redondeo varchar(200) NULL,
-    Cierre_Inicial_TC varchar(200) NULL,
-    Cierre_Final_TC varchar(200) NULL,
-    Cierre_Articulos_TC varchar(200) NULL,
-    Cierre_Exento_TC varchar(200) NULL,
-    Cierre_Gravado_TC varchar(200) NULL,
-    Cierre_Descuento_TC float NULL,
-    Cierre_Impuesto_TC float NULL,
-    Cierre_Redondeo_TC varchar(200) NULL,
-    Cierre_Creditos_TC varchar(200) NULL,
-    Cierre_Devoluciones_TC varchar(200) NULL,
-    Cierre_Notas_Credito_TC varchar(200) NULL,
-    Cierre_No_Creditos_TC varchar(200) NULL,
-    Cierre_No_Devoluciones_TC varchar(200) NULL,
-    Cierre_No_Notas_Credito_TC varchar(200) NULL,
-    Cierre_No_Contados_TC varchar(200) NULL,
-    Cierre_Articulos_FC varchar(200) NULL,
-    Cierre_Exento_FC varchar(200) NULL,
-    Cierre_Gravado_FC varchar(200) NULL,
-    Cierre_Descuento_FC float NULL,
-    Cierre_Impuesto_FC float NULL,
-    Cierre_Redondeo_FC varchar(200) NULL,
-    Cierre_Creditos_FC varchar(200) NULL,
-    Cierre_Devoluciones_FC varchar(200) NULL,
-    Cierre_Notas_Credito_FC varchar(200) NULL,
-    Cierre_No_Creditos_FC varchar(200) NULL,
-    Cierre_No_Devoluciones_FC varchar(200) NULL,
-    Cierre_No_Notas_Credito_FC varchar(200) NULL,
-    Cierre_No_Contados_FC varchar(200) NULL,
-    Cierre_Articulos_CF varchar(200) NULL,
-    Cierre_Exento_CF varchar(200) NULL,
-    Cierre_Gravado_CF varchar(200) NULL,
-    Cierre_Descuento_CF float NULL,
-    Cierre_Impuesto_CF float NULL,
-    Cierre_Redondeo_CF varchar(200) NULL,
-    Cierre_Creditos_CF varchar(200) NULL,
-    Cierre_Devoluciones_CF varchar(200) NULL,
-    Cierre_Notas_Credito_CF varchar(200) NULL,
-    Cierre_No_Creditos_CF varchar(200) NULL,
-    Cierre_No_Devoluciones_CF varchar(200) NULL,
-    Cierre_No_Notas_Credito_CF varchar(200) NULL,
-    Cierre_No_Contados_CF varchar(200) NULL,
-    Cierre_Articulos_NC varchar(200) NULL,
-    Cierre_Exento_NC varchar(200) NULL,
-    Cierre_Gravado_NC varchar(200) NULL,
-    Cierre_Descuento_NC float NULL,
-    Cierre_Impuesto_NC float NULL,
-    Cierre_Redondeo_NC varchar(200) NULL,
-    Cierre_Creditos_NC varchar(200) NULL,
-    Cierre_Devoluciones_NC varchar(200) NULL,
-    Cierre_Notas_Credito_NC varchar(200) NULL,
-    Cierre_No_Creditos_NC varchar(200) NULL,
-    Cierre_No_Devoluciones_NC varchar(200) NULL,
-    Cierre_No_Notas_Credito_NC varchar(200) NULL,
-    Cierre_No_Contados_NC varchar(200) NULL,
-    Cierre_Articulos_ND varchar(200) NULL,
-    Cierre_Exento_ND varchar(200) NULL,
-    Cierre_Gravado_ND varchar(200) NULL,
-    Cierre_Descuento_ND float NULL,
-    Cierre_Impuesto_ND float NULL,
-    Cierre_Redondeo_ND varchar(200) NULL,
-    Cierre_Creditos_ND varchar(200) NULL,
-    Cierre_Devoluciones_ND varchar(200) NULL,
-    Cierre_Notas_Credito_ND varchar(200) NULL,
-    Cierre_No_Creditos_ND varchar(200) NULL,
-    Cierre_No_Devoluciones_ND varchar(200) NULL,
-    Cierre_No_Notas_Credito_ND varchar(200) NULL,
-    Cierre_No_Contados_ND varchar(200) NULL,
-    Cierre_Z_id int NULL,
-    Cierre_Articulos varchar(200) NULL,
-    Cierre_Costo float NULL,
-    Cierre_Exento varchar(200) NULL,
-    Cierre_Exento_Bruto varchar(200) NULL,
-    Cierre_Gravado varchar(200) NULL,
-    Cierre_Gravado_Bruto varchar(200) NULL,
-    Cierre_Subtotal float NULL,
-    Cierre_Descuento float NULL,
-    Cierre_Impuesto float NULL,
-    Cierre_Gasto float NULL,
-    Cierre_Servicio varchar(200) NULL,
-    Cierre_Total_Sin_Redondeo float NULL,
-    Cierre_Total float NULL,
-    Cierre_Retiro varchar(200) NULL,
-    Articulo_Id varchar(50) NULL,
-    Descuento_Id int NULL,
-    Descuento_Fecha_Final datetime NULL,
-    Marca_Comercial_Id bigint NULL,
-    Promocion_Cupon_Id int NULL,
-    Promocion_Fecha_Final datetime NULL,
-    Promocion_Id int NULL,
-    Promocion_Activa bit NULL,
-    ListaP_Hasta datetime NULL,
-    ListaP_Activa bit NULL,
-    ListaP_Id int NULL,
-    Modulo_Id int NULL,
-    Rol_Id int NULL,
-    Vendedor_Id int NULL,
-    Programa_Id int NULL
-)
-GO
--- Caja_Cierre_Retiro: first read at TDepositoRetiro.vb.
-CREATE TABLE Caja_Cierre_Retiro (
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Caja_id int NULL,
-    Cierre_id int NULL,
-    Retiro_id int NULL,
-    Operacion_id int NULL,
-    Usuario_Id int NULL,
-    Retiro_Fecha datetime NULL,
-    Retiro_Usuario_Autoriza int NULL,
-    Retiro_Efectivo float NULL,
-    Retiro_FondoCaja float NULL,
-    Retiro_Cheque float NULL,
-    Retiro_Tarjeta float NULL,
-    Retiro_Monedero float NULL,
-    Retiro_Cupon float NULL,
-    Retiro_NotaCredito float NULL,
-    Retiro_Estado varchar(200) NULL,
-    Deposito_id int NULL,
-    Retiro_MonedaExt float NULL,
-    Retiro_Tipo varchar(200) NULL,
-    TipoGasto_Id int NULL
-)
-GO
--- Caja_Cierre_Retiro_Monedas: first read at TDepositoRetiro.vb.
-CREATE TABLE Caja_Cierre_Retiro_Monedas (
-    Usuario_Nombre varchar(200) NULL,
-    Usuario_Id int NULL,
-    Moneda_Monto float NULL,
-    Retiro_Estado varchar(200) NULL,
-    Moneda_Cambio varchar(200) NULL,
-    Emp_id int NULL,
-    Suc_id int NULL,
-    Caja_id int NULL,
-    Cierre_id int NULL,
-    Retiro_id int NULL,
-    Moneda_id int NULL,
-    Deposito_id int NULL,
-    Deposito_NumeroControl varchar(200) NULL,
-    Encargado_Id int NULL
-)
-GO
--- Caja_Cierre_Retiro_Tarjetas: first read at TDepositoRetiro.vb.
-CREATE TABLE Caja_Cierre_Retiro_Tarjetas (
-    Retiro_Estado varchar(200) NULL,
-    Deposito_id int NULL,
-    Emp_id int NULL,
-    Suc_id int NULL,
-    Caja_id int NULL,
-    Cierre_id int NULL,
-    Retiro_id int NULL,
-    Tarjeta_id int NULL,
-    Tarjeta_Monto float NULL,
-    Autorizador_Id int NULL,
-    Tarjeta_Impuesto float NULL
-)
-GO
 -- Calculo_Detalle: first read at TBoletaExterior.2.vb.
 CREATE TABLE Calculo_Detalle (
     Emp_Id int NULL,
@@ -1336,94 +1156,6 @@ CREATE TABLE Deposito_Moneda (
     Deposito_Monto float NULL
 )
 GO
--- Descuento_Venta: first read at TConteoProducto.6.vb.
-CREATE TABLE Descuento_Venta (
-    Descuento_Monto float NULL,
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Tipo_Id int NULL,
-    Descuento_Precio int NULL,
-    Descuento_Aplica_Express bit NULL,
-    Descuento_Aplica_Automatico bit NULL,
-    Descuento_Aplica_Pago_Tarjeta bit NULL,
-    Descuento_Aplica_Cliente bit NULL,
-    Descuento_Fecha_Inicio datetime NULL,
-    Descuento_Fecha_Final datetime NULL,
-    Descuento_Hora_Inicio datetime NULL,
-    Descuento_Hora_Final datetime NULL,
-    Descuento_Dia float NULL,
-    Descuento_Precio_Default bit NULL,
-    Descuento_Nombre varchar(200) NULL,
-    Descuento_Aplica_Tipo_Cliente bit NULL,
-    Descuento_Aplica_Marca_Comercial float NULL,
-    Descuento_Monto_Credito float NULL,
-    Descuento_Dia1 bit NULL,
-    Descuento_Dia2 bit NULL,
-    Descuento_Dia3 bit NULL,
-    Descuento_Dia4 bit NULL,
-    Descuento_Dia5 bit NULL,
-    Descuento_Dia6 bit NULL,
-    Descuento_Dia7 bit NULL,
-    Descuento_Global bit NULL,
-    Descuento_Monto_Tarjeta float NULL,
-    Descuento_Aplica_Volumen bit NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
-)
-GO
--- Descuento_Venta_Articulo: first read at TConteoProducto.5.vb.
-CREATE TABLE Descuento_Venta_Articulo (
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Articulo_Id varchar(50) NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Descuento_Porcentaje float NULL,
-    Consecutivo int NULL
-)
-GO
--- Descuento_Venta_Categoria: first read at TConteoProducto.5.vb.
-CREATE TABLE Descuento_Venta_Categoria (
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Categoria_Id int NULL,
-    Porcentaje_Contado float NULL,
-    SubCategoria_Id int NULL,
-    SubCategoria2_Id int NULL,
-    SubCategoria3_Id int NULL,
-    SubCategoria4_Id int NULL,
-    Porcentaje_Credito float NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
-)
-GO
--- Descuento_Venta_Departamento: first read at TConteoProducto.6.vb.
-CREATE TABLE Descuento_Venta_Departamento (
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Depto_Id int NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
-)
-GO
--- Descuento_Venta_Proveedor: first read at TConteoProducto.6.vb.
-CREATE TABLE Descuento_Venta_Proveedor (
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Prov_Id int NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    Categoria_Id int NULL
-)
-GO
--- Descuento_Venta_Sucursal: first read at TConteoProducto.6.vb.
-CREATE TABLE Descuento_Venta_Sucursal (
-    Emp_Id int NULL,
-    Descuento_Id int NULL,
-    Suc_Id int NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
-)
-GO
 -- Estadistica_Valuacion_Inventario: first read at TOrdenLocal.10.vb.
 CREATE TABLE Estadistica_Valuacion_Inventario (
     Periodo_id varchar(200) NULL,
@@ -1480,39 +1212,6 @@ CREATE TABLE Estadistica_Vta_Mes_Articulo (
     Suc_Id int NULL,
     Bodega_Id int NULL,
     Articulo_Id varchar(50) NULL
-)
-GO
--- Exp_Suborden_Encabezado: first read at TMovimiento.6.vb.
-CREATE TABLE Exp_Suborden_Encabezado (
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Orden_Id int NULL,
-    Suborden_Mov_Bodega int NULL,
-    Suborden_Mov_Id int NULL,
-    CC_ID int NULL,
-    Suborden_Total float NULL,
-    Estatus_Id varchar(200) NULL,
-    Suborden_Fec_Activar datetime NULL,
-    Suborden_Fec_Despacho datetime NULL,
-    Suborden_Fec_Imprime datetime NULL
-)
-GO
--- Exp_Suborden_Encabezado_Par: first read at TMov_Inventario_Detalle.vb.
-CREATE TABLE Exp_Suborden_Encabezado_Par (
-    Emp_Id int NULL,
-    CC_ID int NULL,
-    Orden_Id int NULL,
-    Suc_Id int NULL,
-    Suborden_Mov_Bodega int NULL,
-    Suborden_Mov_Id int NULL,
-    Estatus_Id varchar(200) NULL,
-    Suborden_Total int NULL,
-    Suborden_Fec_Activar datetime NULL,
-    Suborden_Fec_Despacho datetime NULL,
-    Suborden_Fec_Imprime datetime NULL,
-    Estatus_Picking varchar(200) NULL,
-    Usuario_Id_Picking int NULL,
-    Suborden_Fec_Picking datetime NULL
 )
 GO
 -- Factura_Detalle_Pendiente_Entrega_Lote: first read at TFacturaPendiente.vb.
@@ -2026,82 +1725,6 @@ CREATE TABLE Inv_Guia_Cliente_Detalle (
     Detalle_Fecha_Entrega datetime NULL,
     Detalle_Peso float NULL,
     Detalle_Volumen float NULL
-)
-GO
--- Inv_Guia_Cliente_Encabezado: first read at TGuiaClienteEncabezado.vb.
-CREATE TABLE Inv_Guia_Cliente_Encabezado (
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Guia_Id bigint NULL,
-    Cliente_Id bigint NULL,
-    Cliente_Nombre varchar(200) NULL,
-    Cliente_Direccion varchar(200) NULL,
-    Cliente_Telefono varchar(200) NULL,
-    Cliente_Ruta int NULL,
-    Guia_Estado varchar(200) NULL,
-    Guia_Total_Cobro float NULL,
-    Guia_Total_NoCobro float NULL,
-    Guia_Fecha_Crea datetime NULL,
-    Guia_Usuario_Crea int NULL,
-    Guia_Fecha_Modifica datetime NULL,
-    Guia_Usuario_Modifica int NULL,
-    Guia_Fecha_Aplica datetime NULL,
-    Guia_Usuario_Aplica int NULL,
-    Guia_Fecha_Imprime datetime NULL,
-    Guia_Usuario_Imprime int NULL,
-    Guia_Fecha_Liquida datetime NULL,
-    Guia_Usuario_Liquida int NULL,
-    Guia_Total_Peso_Cobro float NULL,
-    Guia_Total_Peso_NoCobro float NULL,
-    Guia_Total_Volumen_Cobro float NULL,
-    Guia_Total_Volumen_NoCobro float NULL
-)
-GO
--- Inv_Guia_Transportista_Detalle: first read at TGuiaClienteEncabezado.vb.
-CREATE TABLE Inv_Guia_Transportista_Detalle (
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Guia_Id bigint NULL,
-    Detalle_Guia_Cliente bigint NULL,
-    Detalle_Id int NULL,
-    Detalle_Bulto_General float NULL,
-    Detalle_Bulto_Fragil float NULL,
-    Cliente_Id int NULL,
-    Cliente_Nombre varchar(200) NULL,
-    Cliente_Ruta varchar(200) NULL,
-    Guia_Estado varchar(200) NULL,
-    Guia_Fecha_Crea datetime NULL,
-    Guia_Total_Cobro float NULL,
-    Guia_Total_NoCobro float NULL,
-    Guia_Total_Peso_Cobro float NULL,
-    Guia_Total_Peso_NoCobro float NULL,
-    Guia_Total_Volumen_Cobro float NULL,
-    Guia_Total_Volumen_NoCobro float NULL
-)
-GO
--- Inv_Guia_Transportista_Encabezado: first read at TGuiaClienteEncabezado.vb.
-CREATE TABLE Inv_Guia_Transportista_Encabezado (
-    Guia_Estado varchar(200) NULL,
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Guia_Id bigint NULL,
-    Camion_Id int NULL,
-    Chofer_Id int NULL,
-    Guia_Fecha_Salida datetime NULL,
-    Guia_Fecha_Ingreso datetime NULL,
-    Guia_Observacion varchar(200) NULL,
-    Guia_Fecha_Crea datetime NULL,
-    Guia_Usuario_Crea int NULL,
-    Guia_Fecha_Modifica datetime NULL,
-    Guia_Usuario_Modifica int NULL,
-    Guia_Fecha_Aplica datetime NULL,
-    Guia_Usuario_Aplica int NULL,
-    Guia_Fecha_Imprime datetime NULL,
-    Guia_Usuario_Imprime int NULL,
-    Guia_Fecha_DesAplica datetime NULL,
-    Guia_Usuario_DesAplica int NULL,
-    Guia_Fecha_Liquida datetime NULL,
-    Guia_Usuario_Liquida int NULL
 )
 GO
 -- inv_hablador_format_detalle: first read at THablador.vb.
@@ -2630,61 +2253,6 @@ CREATE TABLE PV_Prefactura_Detalle (
     CC_id int NULL
 )
 GO
--- PV_Servicio_Impuesto: first read at TFacturaInv.5.vb.
-CREATE TABLE PV_Servicio_Impuesto (
-    Impuesto_Id int NULL,
-    Emp_Id int NULL,
-    Servicio_Id varchar(200) NULL,
-    SI_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    Impuesto_Nombre varchar(200) NULL
-)
-GO
--- Recibo_Forma_Pago: first read at TDepositoRetiro.vb.
-CREATE TABLE Recibo_Forma_Pago (
-    Emp_Id int NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Recibo_Id int NULL,
-    Pago_Id int NULL,
-    Pago_Numero varchar(200) NULL,
-    Pago_Fecha datetime NULL,
-    Pago_Descripcion varchar(200) NULL,
-    Banco_Id int NULL,
-    Pago_Total float NULL,
-    Pago_Total_Moneda money NULL,
-    Pago_Total_Tipo_Cambio money NULL,
-    Moneda_Id int NULL,
-    Tipo_Id int NULL,
-    Pago_Aprovacion varchar(200) NULL,
-    MonederoTarj_Id varchar(200) NULL,
-    Tarjeta_id int NULL,
-    Pago_Suc_Ref int NULL,
-    Pago_Caj_Ref int NULL,
-    Pago_Fac_Ref int NULL,
-    Cierre_Id int NULL,
-    Autorizador_Id int NULL
-)
-GO
--- Tarjeta: first read at TDepositoRetiro.vb.
-CREATE TABLE Tarjeta (
-    Tarjeta_Nombre varchar(200) NULL,
-    Emp_Id int NULL,
-    Tarjeta_Id int NULL,
-    Tarjeta_Activa bit NULL,
-    Tarjeta_Fec_Actualizacion datetime NULL,
-    Codigo_Interfaz varchar(200) NULL,
-    Tarjeta_Porcentaje float NULL,
-    Articulo_Id varchar(50) NULL,
-    Articulo_Nombre varchar(200) NULL,
-    Prov_Id int NULL,
-    Prov_Nombre varchar(200) NULL,
-    Categoria_Id int NULL,
-    Categoria_Nombre varchar(200) NULL,
-    Depto_Id int NULL,
-    Depto_Nombre varchar(200) NULL
-)
-GO
 -- Ticket_Detalle_Lote: first read at TFacturaInv.6.vb.
 CREATE TABLE Ticket_Detalle_Lote (
     Emp_id int NULL,
@@ -2700,51 +2268,11 @@ CREATE TABLE Ticket_Detalle_Lote (
     Lote_Fecha_Vencimiento datetime NULL
 )
 GO
--- Ticket_Detalle_Servicio_Impuesto: first read at TFacturaInv.vb.
-CREATE TABLE Ticket_Detalle_Servicio_Impuesto (
-    Emp_Id int NULL,
-    TipoDoc_id int NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Servicio_id int NULL,
-    Impuesto_Id int NULL,
-    Impuesto_Porc float NULL,
-    Impuesto_Monto float NULL,
-    Impuesto_Porc_Original float NULL,
-    Impuesto_Porc_Exoneracion float NULL
-)
-GO
--- Tipo_Mov_Inventario: first read at TMovimiento.8.vb.
-CREATE TABLE Tipo_Mov_Inventario (
-    Tipo_Suma_Inventario bit NULL,
-    Emp_Id int NULL,
-    Tipo_Id int NULL,
-    Tipo_Mov_Merma bit NULL,
-    Tipo_Nombre varchar(200) NULL,
-    Tipo_Tipo_Movimiento int NULL,
-    Tipo_Estadistica bit NULL,
-    Tipo_InterBodega bit NULL,
-    Tipo_Fec_Actualizacion datetime NULL,
-    Tipo_Activo bit NULL
-)
-GO
 -- Tipo_Presentacion: first read at TConteoProducto.vb.
 CREATE TABLE Tipo_Presentacion (
     Tipo_Presentacion_Id int NULL,
     Tipo_Presentacion_Nombre varchar(200) NULL,
     Emp_id int NULL
-)
-GO
--- Unidad: first read at TOrdenExterior.6.vb.
-CREATE TABLE Unidad (
-    Emp_Id int NULL,
-    Unidad_Id int NULL,
-    Unidad_Nombre varchar(200) NULL,
-    Unidad_Tipo varchar(200) NULL,
-    Unidad_Default bit NULL,
-    Unidad_Simbolo varchar(200) NULL,
-    Unidad_Fec_Actualizacion datetime NULL
 )
 GO
 -- Boleta_Local_Detalle_Desc_Hist: the applied receipts' line discounts, as boleta_local_detalle_Desc.
@@ -2819,21 +2347,6 @@ CREATE TABLE Factura_Detalle_Lote (
     Lote_Cantidad float NULL,
     Lote_Vence int NULL,
     Lote_Fecha_Vencimiento datetime NULL
-)
-GO
--- Factura_Detalle_Servicio_Impuesto: the taxes of invoice service lines, as Ticket_Detalle_Servicio_Impuesto.
-CREATE TABLE Factura_Detalle_Servicio_Impuesto (
-    Emp_Id int NULL,
-    TipoDoc_id int NULL,
-    Suc_Id int NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Servicio_id int NULL,
-    Impuesto_Id int NULL,
-    Impuesto_Porc float NULL,
-    Impuesto_Monto float NULL,
-    Impuesto_Porc_Original float NULL,
-    Impuesto_Porc_Exoneracion float NULL
 )
 GO
 -- Procedures of 025. Stock lives in Articulo_X_Bodega (AxB_Existencia), costs in Articulo_x_Sucursal;
@@ -3799,21 +3312,7 @@ BEGIN
     SELECT @Reclamo AS Reclamo
 END
 GO
--- Functions of 025. FN_Tabla: the items of a comma-separated list, one row each (Id).
-CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
-    SELECT LTRIM(RTRIM(value)) AS Id FROM STRING_SPLIT(@Lista, ',') WHERE LTRIM(RTRIM(value)) <> ''
-)
-GO
--- FN_Tabla_Emp_Suc_Bod_Doc: a comma-separated list of documents, each company-branch-warehouse-document, as rows.
-CREATE FUNCTION dbo.FN_Tabla_Emp_Suc_Bod_Doc(@Lista varchar(max)) RETURNS TABLE AS RETURN (
-    SELECT CAST(LEFT(V, P1 - 1) AS int) AS Emp_ID, CAST(SUBSTRING(V, P1 + 1, P2 - P1 - 1) AS int) AS Suc_Id,
-           CAST(SUBSTRING(V, P2 + 1, P3 - P2 - 1) AS int) AS Bod_Id, CAST(SUBSTRING(V, P3 + 1, 50) AS bigint) AS Doc_Id
-    FROM (SELECT V, P1, P2, CHARINDEX('-', V, P2 + 1) AS P3
-          FROM (SELECT V, P1, CHARINDEX('-', V, P1 + 1) AS P2
-                FROM (SELECT LTRIM(RTRIM(value)) AS V, CHARINDEX('-', value) AS P1 FROM STRING_SPLIT(@Lista, ',') WHERE LTRIM(RTRIM(value)) <> '') A) B) C
-    WHERE P1 > 0 AND P2 > 0 AND P3 > 0
-)
-GO
+-- Functions of 025.
 -- Obtener_Existencia_Lote: the stock of a lot of an article in a warehouse.
 CREATE FUNCTION dbo.Obtener_Existencia_Lote(@Emp_Id int, @Suc_Id int, @Bodega_Id int, @Articulo_Id varchar(50), @Lote_Numero varchar(50)) RETURNS float AS
 BEGIN
