@@ -139,4 +139,26 @@ Public Class CatalogoProcedimientosTests
         Assert.Equal(4, CInt(Leer("Caracteristica_x_Articulo", 7909).Select("Articulo_Id = 'V7909'").Single()("CaracterSubGrupoDet_Id")))
         Assert.Equal("¿Talla?", CStr(Leer("Articulo_PregFrecuentes", 7909).Select("Articulo_Id = 'V7909'").Single()("PregFrec_Descripcion")))
     End Sub
+
+    <Fact>
+    Public Sub ClienteFrecuente_Reiniciar_DejaLasTarjetasDelPlanSinPuntos()
+        Filas(7910, "Cliente_Frecuente_Tarjeta", {"CF_Id", 1, "CF_Tarjeta_Id", "T1", "CF_Tarjeta_Punto_Gl_Ganado", 500, "CF_Tarjeta_Punto_Gl_Canjeado", 100},
+              {"CF_Id", 2, "CF_Tarjeta_Id", "T2", "CF_Tarjeta_Punto_Gl_Ganado", 300, "CF_Tarjeta_Punto_Gl_Canjeado", 0})
+        Assert.Equal("", New WCFCatalogo().Cliente_Frecuente_Reiniciar(Token(), 7910, 1))
+        Dim tarjetas = Leer("Cliente_Frecuente_Tarjeta", 7910)
+        Assert.Equal(0L, CLng(tarjetas.Select("CF_Id = 1").Single()("CF_Tarjeta_Punto_Gl_Ganado")))
+        Assert.Equal(0L, CLng(tarjetas.Select("CF_Id = 1").Single()("CF_Tarjeta_Punto_Gl_Canjeado")))
+        Assert.Equal(300L, CLng(tarjetas.Select("CF_Id = 2").Single()("CF_Tarjeta_Punto_Gl_Ganado")))
+    End Sub
+
+    <Fact>
+    Public Sub PedidosWeb_PendientesDePrefactura_ConSusLineas()
+        Filas(7911, "Inv_Pedido_Web_Encabezado", {"Suc_Id", 1, "PedidoWeb_Id", 1, "Bodega_Id", 1, "Cliente_Id", 5, "Usuario_Id", 1, "PedidoWeb_Fec_Transaccion", Now, "PedidoWeb_Procesado", False},
+              {"Suc_Id", 1, "PedidoWeb_Id", 2, "Bodega_Id", 1, "Cliente_Id", 6, "Usuario_Id", 1, "PedidoWeb_Fec_Transaccion", Now, "PedidoWeb_Procesado", True})
+        Filas(7911, "Inv_Pedido_Web_Detalle", {"Suc_Id", 1, "PedidoWeb_Id", 1, "Detalle_Id", 1, "Articulo_Id", "A7911", "Detalle_Cantidad", 2.0},
+              {"Suc_Id", 1, "PedidoWeb_Id", 2, "Detalle_Id", 1, "Articulo_Id", "B7911", "Detalle_Cantidad", 3.0})
+        Dim ds = New WCFCatalogoAux3().Pedido_Web_Determinar_Pedidos_Web_Pendientes_Prefactura(Token(), 7911)
+        Assert.Equal(5, CInt(ds.Tables("Encabezado").Rows.Cast(Of DataRow).Single()("Cliente_Id")))
+        Assert.Equal("A7911", CStr(ds.Tables("Detalle").Rows.Cast(Of DataRow).Single()("Articulo_Id")))
+    End Sub
 End Class
