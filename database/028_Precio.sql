@@ -519,3 +519,63 @@ BEGIN
             OR (ISNULL(PAxS_PrecioMaximo, 0) > 0 AND CASE @Destino WHEN 2 THEN PAxS_Precio2 WHEN 3 THEN PAxS_Precio3 WHEN 4 THEN PAxS_Precio4 WHEN 5 THEN PAxS_Precio5 WHEN 6 THEN PAxS_Precio6 ELSE PAxS_Precio1 END > PAxS_PrecioMaximo))
 END
 GO
+-- Cost import (TPrecioArticuloImportacioncosto.Generar): a new import of the company (Precio_Articulo_Importacion_costo)
+-- lists in Precio_Articulo_Exceden_Costo, pending ('P'), each article whose first supplier (Precio_Articulo_X_Proveedor,
+-- lowest PAxP_Orden) now costs more (Articulo_x_Proveedor_Agencia) than the net cost in force in its branches;
+-- the import's header is returned. Autorizo puts the imported cost of an article ('' = all of the import) in its
+-- branches as the calculated cost and marks it 'A'; Rechazo marks it 'R'.
+CREATE PROCEDURE dbo.Precio_Importacion_Costo @Emp_Id int, @Usuario varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Importacion bigint
+    SELECT @Importacion = ISNULL(MAX(Articulo_Importacion_id), 0) + 1 FROM Precio_Articulo_Importacion_costo WHERE Emp_Id = @Emp_Id
+    INSERT INTO Precio_Articulo_Importacion_costo (Emp_Id, Articulo_Importacion_id, Parametro_Fecha_Actualizacion)
+    VALUES (@Emp_Id, @Importacion, GETDATE())
+    INSERT INTO Precio_Articulo_Exceden_Costo (Emp_Id, Articulo_Importacion_id, Articulo_Id, Prov_Id, Art_Exc_Costo_Neto,
+           Art_Exc_Costo_Neto_Actual, Art_Exc_Costo_Bruto, Art_Exc_Costo_Bruto_Actual, Art_Exc_Precio_Maximo, Art_Exc_Precio_Maximo_Actual,
+           Art_Exc_Estado, Art_Exc_Fecha_Actualizacion)
+    SELECT P.Emp_Id, @Importacion, P.Articulo_Id, P.Prov_Id, C.Costo, S.Costo_Neto, C.Costo, S.Costo_Bruto, S.Precio_Maximo, S.Precio_Maximo,
+           'P', GETDATE()
+      FROM Precio_Articulo_X_Proveedor P
+           INNER JOIN (SELECT Emp_Id, Articulo_Id, Prov_Id, MAX(AxPA_Costo) Costo FROM Articulo_x_Proveedor_Agencia
+                        GROUP BY Emp_Id, Articulo_Id, Prov_Id) C ON C.Emp_Id = P.Emp_Id AND C.Articulo_Id = P.Articulo_Id AND C.Prov_Id = P.Prov_Id
+           INNER JOIN (SELECT Emp_Id, Articulo_Id, MAX(PAxS_CostoNeto_Actual) Costo_Neto, MAX(PAxS_CostoBruto_Actual) Costo_Bruto,
+                              MAX(PAxS_PrecioMaximo_Actual) Precio_Maximo
+                         FROM Precio_Articulo_x_Sucursal GROUP BY Emp_Id, Articulo_Id) S ON S.Emp_Id = P.Emp_Id AND S.Articulo_Id = P.Articulo_Id
+     WHERE P.Emp_Id = @Emp_Id AND C.Costo > ISNULL(S.Costo_Neto, 0)
+       AND ISNULL(P.PAxP_Orden, 0) = (SELECT MIN(ISNULL(Q.PAxP_Orden, 0)) FROM Precio_Articulo_X_Proveedor Q
+                                       WHERE Q.Emp_Id = P.Emp_Id AND Q.Articulo_Id = P.Articulo_Id);
+    SELECT I.Emp_Id, I.Articulo_Importacion_id, I.Parametro_Fecha_Actualizacion, @Usuario Usuario,
+           (SELECT COUNT(*) FROM Precio_Articulo_Exceden_Costo E WHERE E.Emp_Id = I.Emp_Id AND E.Articulo_Importacion_id = I.Articulo_Importacion_id) Articulos
+      FROM Precio_Articulo_Importacion_costo I
+     WHERE I.Emp_Id = @Emp_Id AND I.Articulo_Importacion_id = @Importacion
+END
+GO
+CREATE PROCEDURE dbo.Precio_Importacion_Costo_Autorizo @Emp_Id int, @Importacion_Id bigint, @Articulo_Id varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Precio_Articulo_x_Sucursal
+       SET PAxS_CostoNeto = (SELECT MAX(E.Art_Exc_Costo_Neto) FROM Precio_Articulo_Exceden_Costo E WHERE E.Emp_Id = @Emp_Id
+                                AND E.Articulo_Importacion_id = @Importacion_Id AND E.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id),
+           PAxS_CostoBruto = (SELECT MAX(E.Art_Exc_Costo_Bruto) FROM Precio_Articulo_Exceden_Costo E WHERE E.Emp_Id = @Emp_Id
+                                AND E.Articulo_Importacion_id = @Importacion_Id AND E.Articulo_Id = Precio_Articulo_x_Sucursal.Articulo_Id)
+     WHERE Emp_Id = @Emp_Id
+       AND Articulo_Id IN (SELECT E.Articulo_Id FROM Precio_Articulo_Exceden_Costo E WHERE E.Emp_Id = @Emp_Id
+                              AND E.Articulo_Importacion_id = @Importacion_Id AND E.Art_Exc_Estado = 'P'
+                              AND (@Articulo_Id IS NULL OR @Articulo_Id = '' OR E.Articulo_Id = @Articulo_Id))
+    UPDATE Precio_Articulo_Exceden_Costo SET Art_Exc_Estado = 'A', Art_Exc_Fecha_Actualizacion = GETDATE()
+     WHERE Emp_Id = @Emp_Id AND Articulo_Importacion_id = @Importacion_Id AND Art_Exc_Estado = 'P'
+       AND (@Articulo_Id IS NULL OR @Articulo_Id = '' OR Articulo_Id = @Articulo_Id)
+END
+GO
+CREATE PROCEDURE dbo.Precio_Importacion_Costo_Rechazo @Emp_Id int, @Importacion_Id bigint, @Articulo_Id varchar(50)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Precio_Articulo_Exceden_Costo SET Art_Exc_Estado = 'R', Art_Exc_Fecha_Actualizacion = GETDATE()
+     WHERE Emp_Id = @Emp_Id AND Articulo_Importacion_id = @Importacion_Id AND Art_Exc_Estado = 'P'
+       AND (@Articulo_Id IS NULL OR @Articulo_Id = '' OR Articulo_Id = @Articulo_Id)
+END
+GO

@@ -214,4 +214,23 @@ Public Class PrecioTests
         Assert.Equal("P", vCalculado.Col.PAxS_Estado)
         Assert.Equal(0D, CDec(Escalar("Select PAxS_Precio2 From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 2", vEmpresa)))
     End Sub
+
+    ' A supplier cost above the net cost in force enters the cost import, and authorizing it makes it the calculated cost.
+    <Fact>
+    Public Sub ImportacionCosto_ListaElCostoMayorYAlAutorizarloLoCalcula()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vArticulo = "I" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, @p1, 'Leche 1l')", vEmpresa, vArticulo)
+        Assert.True(Precio(vEmpresa, 1, vArticulo, 0).Insert())
+        Escalar("Insert Into Precio_Articulo_X_Proveedor (Emp_Id, Articulo_Id, Prov_Id, PAxP_Orden) Values (@p0, @p1, 7, 1)", vEmpresa, vArticulo)
+        Escalar("Insert Into Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo) Values (@p0, @p1, 7, 1, 500)", vEmpresa, vArticulo)
+
+        Dim vImportacion As New TPrecioArticuloImportacioncosto(Conexion())
+        Assert.Equal("", vImportacion.Generar(vEmpresa, "admin"))
+        Dim vEncabezado = vImportacion.Data.Tables("Encabezado").Rows(0)
+        Assert.Equal(1, CInt(vEncabezado("Articulos")))
+        Assert.Equal("", New TPrecioArticuloImportacioncosto(Conexion()).Autorizo(vEmpresa, CInt(vEncabezado("Articulo_Importacion_id")), vArticulo))
+        Assert.Equal(500D, CDec(Escalar("Select PAxS_CostoNeto From Precio_Articulo_x_Sucursal Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vArticulo)))
+        Assert.Equal("A", CStr(Escalar("Select Art_Exc_Estado From Precio_Articulo_Exceden_Costo Where Emp_Id = @p0", vEmpresa)))
+    End Sub
 End Class
