@@ -455,6 +455,31 @@ GO
 -- Tables the code of this part (and its 015 facade methods) reads or writes.
 -- TCXCRecibo.5.vb:114
 CREATE TABLE Autorizador_Servicio (
+    Autorizador_Nombre varchar(255) NULL,
+    Autorizador_Nombre_Archivo varchar(255) NULL,
+    Autorizador_FTP_URL varchar(255) NULL,
+    Autorizador_FTP_Directorio varchar(255) NULL,
+    Autorizador_FTP_Usuario varchar(255) NULL,
+    Autorizador_FTP_Clave varchar(255) NULL,
+    Autorizador_Fec_Actualizacion datetime NULL,
+    Autorizador_CodigoInterno varchar(255) NULL,
+    Autorizador_URL varchar(255) NULL,
+    Autorizador_Usuario varchar(255) NULL,
+    Autorizador_Clave varchar(255) NULL,
+    Autorizador_Llave varchar(255) NULL,
+    Usuario_Id int NULL,
+    Autorizador_Estado varchar(255) NULL,
+    Autorizador_Banco int NULL,
+    Autorizador_Canal varchar(255) NULL,
+    Autorizador_Conciliacion_Archivo bit NULL,
+    Autorizador_Actualiza_Llaves int NULL,
+    Autorizador_Requiere_Confirmacion int NULL,
+    Autorizador_URL_Paquetes varchar(255) NULL,
+    Autorizador_Codigo_Interfaz varchar(255) NULL,
+    Autorizador_Permite_Consulta_saldo bit NULL,
+    Autorizador_TimeOut int NULL,
+    Autorizador_Intentos_TimeOut int NULL,
+    Autorizador_Activa_Confirmacion_Recargas bit NULL,
     Autorizador_Parametrizacion_Cadena varchar(255) NULL,
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
@@ -466,6 +491,18 @@ GO
 
 -- TCXCRecibo.5.vb:24
 CREATE TABLE Autorizador_Servicio_x_Cadena (
+    AxC_Usuario varchar(255) NULL,
+    AxC_Clave varchar(255) NULL,
+    AxC_URL varchar(255) NULL,
+    AxC_Banco int NULL,
+    AxC_Agencia int NULL,
+    AxC_Canal varchar(255) NULL,
+    AxC_Activo bit NULL,
+    AxC_Fec_Actualizacion datetime NULL,
+    AXC_TimeOut int NULL,
+    AXC_Intentos_TimeOut int NULL,
+    AxC_URL_Paquetes varchar(255) NULL,
+    AxC_Activa_Confirmacion_Recargas bit NULL,
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
@@ -475,6 +512,13 @@ GO
 
 -- TCXCRecibo.10.vb:49
 CREATE TABLE Autorizador_X_Tarjeta (
+    AxT_Orden int NULL,
+    AxT_Retension decimal(18,4) NULL,
+    AxT_Comision decimal(18,4) NULL,
+    AxT_RetencionIV float NULL,
+    AxT_IVAComision float NULL,
+    AxT_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Tarjeta_Id int NULL,
     Autorizador_id int NULL
@@ -483,6 +527,27 @@ GO
 
 -- 8.CUENTAS_POR_COBRAR.vb:205 (first seen in 025)
 CREATE TABLE Inv_Guia_Cliente_Encabezado (
+    Cliente_Id bigint NULL,
+    Cliente_Nombre varchar(255) NULL,
+    Cliente_Direccion varchar(255) NULL,
+    Cliente_Telefono varchar(255) NULL,
+    Cliente_Ruta int NULL,
+    Guia_Total_Cobro float NULL,
+    Guia_Total_NoCobro float NULL,
+    Guia_Fecha_Crea datetime NULL,
+    Guia_Usuario_Crea int NULL,
+    Guia_Fecha_Modifica datetime NULL,
+    Guia_Usuario_Modifica int NULL,
+    Guia_Fecha_Aplica datetime NULL,
+    Guia_Usuario_Aplica int NULL,
+    Guia_Fecha_Imprime datetime NULL,
+    Guia_Usuario_Imprime int NULL,
+    Guia_Fecha_Liquida datetime NULL,
+    Guia_Usuario_Liquida int NULL,
+    Guia_Total_Peso_Cobro float NULL,
+    Guia_Total_Peso_NoCobro float NULL,
+    Guia_Total_Volumen_Cobro float NULL,
+    Guia_Total_Volumen_NoCobro float NULL,
     Guia_Estado varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
@@ -492,6 +557,9 @@ GO
 
 -- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
 CREATE TABLE Inv_Guia_Transportista_Detalle (
+    Detalle_Id int NULL,
+    Detalle_Bulto_General varchar(255) NULL,
+    Detalle_Bulto_Fragil varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Guia_Id int NULL,
@@ -501,6 +569,23 @@ GO
 
 -- 8.CUENTAS_POR_COBRAR.vb:222 (first seen in 025)
 CREATE TABLE Inv_Guia_Transportista_Encabezado (
+    Camion_Id int NULL,
+    Chofer_Id int NULL,
+    Guia_Fecha_Salida datetime NULL,
+    Guia_Fecha_Ingreso datetime NULL,
+    Guia_Observacion varchar(255) NULL,
+    Guia_Fecha_Crea datetime NULL,
+    Guia_Usuario_Crea int NULL,
+    Guia_Fecha_Modifica datetime NULL,
+    Guia_Usuario_Modifica int NULL,
+    Guia_Fecha_Aplica datetime NULL,
+    Guia_Usuario_Aplica int NULL,
+    Guia_Fecha_Imprime datetime NULL,
+    Guia_Usuario_Imprime int NULL,
+    Guia_Fecha_DesAplica datetime NULL,
+    Guia_Usuario_DesAplica int NULL,
+    Guia_Fecha_Liquida datetime NULL,
+    Guia_Usuario_Liquida int NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Guia_Id int NULL,
@@ -510,6 +595,29 @@ GO
 
 -- TCXCRecibo.4.vb:215
 CREATE TABLE Servicio_Externo (
+    Servicio_Pago_App varchar(255) NULL,
+    Servicio_Proveedor_Servicio_Activo bit NULL,
+    Servicio_Activo bit NULL,
+    Servicio_Permite_Reversion bit NULL,
+    Servicio_Permite_Cobro_Tardio bit NULL,
+    Servicio_Tipo_Monto_Permitido int NULL,
+    Servicio_Paga_Montos_Mayores bit NULL,
+    Servicio_Paga_Montos_Menores bit NULL,
+    Servicio_Monto_Minimo float NULL,
+    Servicio_Monto_Maximo float NULL,
+    Servicio_Pago_Efectivo bit NULL,
+    Servicio_Pago_Tarjeta bit NULL,
+    Servicio_Pago_Extranjera bit NULL,
+    Servicio_Pago_Cheque bit NULL,
+    Servicio_Monto float NULL,
+    Servicio_Fec_Actualizacion datetime NULL,
+    Servicio_Antiguedad_Cobro bit NULL,
+    Servicio_Nombre_Proveedor varchar(255) NULL,
+    Servicio_Venta_Paquetes bit NULL,
+    Servicio_Formato_Busqueda varchar(255) NULL,
+    Servicio_Etiqueta_Busqueda varchar(255) NULL,
+    Imagen_Path varchar(255) NULL,
+    Servicio_Activo_Quiosco bit NULL,
     Servicio_Empresa_Servicio_Nombre varchar(255) NULL,
     Servicio_Pie_Pagina varchar(255) NULL,
     Emp_Id smallint NULL,
@@ -528,6 +636,7 @@ GO
 
 -- TCXCRecibo.5.vb:177
 CREATE TABLE Servicio_Externo_Llave_Consulta (
+    Servicio_Fec_Actualizacion datetime NULL,
     Servicio_Llave_Nombre varchar(255) NULL,
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
@@ -538,6 +647,8 @@ GO
 
 -- TCXCRecibo.4.vb:216
 CREATE TABLE Servicio_Externo_Tipo (
+    Tipo_Fec_Actualizacion datetime NULL,
+    Tipo_Activo_Quiosco bit NULL,
     Tipo_Nombre varchar(255) NULL,
     Emp_Id smallint NULL,
     Tipo_Id int NULL

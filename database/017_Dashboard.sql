@@ -247,6 +247,7 @@ GO
 
 -- TDashboardData.2.vb:155
 CREATE TABLE Sucursal_Meta (
+    Meta_Fecha_Actualizacion datetime NULL,
     Meta_Monto float NULL,
     Porc_Merma float NULL,
     Meta_Dias_Habiles int NULL,

@@ -168,7 +168,7 @@ GO
 -- TEcoArticuloSugerido.vb:101
 CREATE TABLE Eco_Articulo_Sugerido (
     Emp_Id int NULL,
-    Sustituto_Id int NULL,
+    Sustituto_Id varchar(50) NULL,
     Articulo_Id varchar(255) NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Consecutivo bigint NULL

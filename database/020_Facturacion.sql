@@ -168,6 +168,28 @@ GO
 
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora (
+    Aseguradora_Nombre varchar(255) NULL,
+    Aseguradora_Activa bit NULL,
+    Usuario_Id int NULL,
+    GrupoObs_Id int NULL,
+    Aseguradora_Imprime_Ticket bit NULL,
+    Aseguradora_Interfaz_Externa bit NULL,
+    Aseguradora_Nombre_Interfaz varchar(255) NULL,
+    Aseguradora_URL_Interfaz varchar(255) NULL,
+    Aseguradora_Usuario_Interfaz varchar(255) NULL,
+    Aseguradora_Password_Interfaz varchar(255) NULL,
+    Aseguradora_Publicacion_Interfaz int NULL,
+    Aseguradora_Fec_Actualizacion datetime NULL,
+    Aseguradora_Copago_Desc_Financiero bit NULL,
+    Aseguradora_Digita_Poliza_No_Existe bit NULL,
+    Aseguradora_Formula_Copago int NULL,
+    Aseguradora_Acumula_Monedero bit NULL,
+    Doc_Id int NULL,
+    SubDoc_Id int NULL,
+    Aseguradora_SubDoc_Defecto bit NULL,
+    Aseguradora_Descuento_Articulo bit NULL,
+    Aseguradora_Descuento_Nota bit NULL,
+    Aseguradora_Imprime_Copago bit NULL,
     Aseguradora_Id int NULL,
     Emp_Id smallint NULL
 )
@@ -175,6 +197,8 @@ GO
 
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora_Articulo (
+    ArticuloAseg_Fec_Actualizacion datetime NULL,
+    Aseguradora_Articulo_Id int NULL,
     Aseguradora_Id int NULL,
     Aseguradora_Articulo_Descuento float NULL,
     Articulo_Id varchar(255) NULL
@@ -391,6 +415,7 @@ GO
 
 -- TRetiroCaja.vb:194 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro (
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -446,6 +471,8 @@ GO
 
 -- TRetiroCaja.vb:1008 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Monedas (
+    Retiro_Estado varchar(255) NULL,
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -459,6 +486,8 @@ GO
 
 -- TRetiroCaja.vb:1054 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Tarjetas (
+    Retiro_Estado varchar(255) NULL,
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -695,6 +724,11 @@ GO
 
 -- TFacturaLinea.16.vb:25
 CREATE TABLE Cliente_Frecuente (
+    CF_Fec_Actualizacion datetime NULL,
+    CF_Nombre varchar(255) NULL,
+    CF_Monto_Minimo float NULL,
+    CF_Punto_Valor float NULL,
+    CF_Rebajar bit NULL,
     CF_id int NULL,
     CF_Punto_Costo float NULL,
     CF_Punto_Minimo varchar(255) NULL,
@@ -706,6 +740,7 @@ GO
 
 -- TFacturaLinea.16.vb:63
 CREATE TABLE Cliente_Frecuente_Articulos (
+    CF_Fec_Actualizacion datetime NULL,
     CF_Tipo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_id int NULL,
@@ -715,6 +750,7 @@ GO
 
 -- TFacturaLinea.16.vb:66
 CREATE TABLE Cliente_Frecuente_Sucursal (
+    CF_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     CF_id int NULL,
     Suc_id smallint NULL
@@ -723,6 +759,21 @@ GO
 
 -- TFacturaLinea.16.vb:35
 CREATE TABLE Cliente_Frecuente_Tarjeta (
+    Cliente_Id bigint NULL,
+    CF_Tarjeta_Estado varchar(255) NULL,
+    CF_Tarjeta_Nombre varchar(255) NULL,
+    CF_Tarjeta_Cedula varchar(255) NULL,
+    CF_Tarjeta_Apdo varchar(255) NULL,
+    CF_Tarjeta_Direccion varchar(255) NULL,
+    CF_Tarjeta_Email varchar(255) NULL,
+    CF_Tarjeta_Celular varchar(255) NULL,
+    CF_Tarjeta_Fax varchar(255) NULL,
+    CF_Tarjeta_Telefono varchar(255) NULL,
+    CF_Tarjeta_Fec_Actualizacion datetime NULL,
+    CF_Tarjeta_Punto_Gl_Canjeado bigint NULL,
+    CF_Tarjeta_Punto_Gl_Ganado bigint NULL,
+    CF_Tarjeta_Punto_Lc_Canjeado bigint NULL,
+    CF_Tarjeta_Punto_Lc_Ganado bigint NULL,
     Emp_Id smallint NULL,
     CF_id int NULL,
     CF_Tarjeta_Id varchar(255) NULL
@@ -731,6 +782,7 @@ GO
 
 -- TFacturaLinea.4.vb:178
 CREATE TABLE Comision_Detalle (
+    Comision_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
@@ -750,6 +802,15 @@ GO
 
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
+    Afiliado_Activo bit NULL,
+    Convenio_Id int NULL,
+    Afiliado_Nombre varchar(255) NULL,
+    Afiliado_Identificacion varchar(255) NULL,
+    Parentesco_Id int NULL,
+    Afiliado_Monto_Maximo float NULL,
+    Afiliado_Numero_Carne varchar(255) NULL,
+    Usuario_Id int NULL,
+    Convenio_Afiliado_Fec_Actualizacion datetime NULL,
     Afiliado_Saldo float NULL,
     Convenio_Afiliado_Id int NULL
 )
@@ -757,6 +818,7 @@ GO
 
 -- TRetiroCaja.vb:1141
 CREATE TABLE Denominacion (
+    Denominacion_Fec_Actualizacion datetime NULL,
     Denominacion_Id float NULL,
     Denominacion_Valor float NULL
 )
@@ -764,6 +826,16 @@ GO
 
 -- TFacturaLinea.11.vb:100 (first seen in 025)
 CREATE TABLE Descuento_Venta (
+    Descuento_Dia1 bit NULL,
+    Descuento_Dia2 bit NULL,
+    Descuento_Dia3 bit NULL,
+    Descuento_Dia4 bit NULL,
+    Descuento_Dia5 bit NULL,
+    Descuento_Dia6 bit NULL,
+    Descuento_Dia7 bit NULL,
+    Descuento_Monto_Tarjeta float NULL,
+    Descuento_Aplica_Volumen bit NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
     Descuento_Global bit NULL,
     Descuento_Id int NULL,
     Tipo_id int NULL,
@@ -790,6 +862,9 @@ GO
 
 -- TFacturaLinea.11.vb:114 (first seen in 025)
 CREATE TABLE Descuento_Venta_Articulo (
+    Descuento_Porcentaje float NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
     Articulo_id varchar(255) NULL
@@ -798,6 +873,8 @@ GO
 
 -- TFacturaLinea.11.vb:127 (first seen in 013)
 CREATE TABLE Descuento_Venta_Articulo_Excluido (
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL,
     Articulo_Id varchar(255) NULL
@@ -806,6 +883,8 @@ GO
 
 -- TFacturaLinea.11.vb:164 (first seen in 025)
 CREATE TABLE Descuento_Venta_Categoria (
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
     Categoria_id int NULL,
@@ -820,6 +899,7 @@ GO
 
 -- TFacturaLinea.12.vb:114 (first seen in 013)
 CREATE TABLE Descuento_Venta_Cliente (
+    Descuento_Fec_Actualizacion datetime NULL,
     Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL
@@ -828,6 +908,7 @@ GO
 
 -- TFacturaLinea.11.vb:220 (first seen in 025)
 CREATE TABLE Descuento_Venta_Departamento (
+    Descuento_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
     Depto_id int NULL
@@ -836,6 +917,8 @@ GO
 
 -- TFacturaLinea.12.vb:167
 CREATE TABLE Descuento_Venta_Marca_Comercial (
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Marca_Comercial_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL
@@ -844,6 +927,8 @@ GO
 
 -- TFacturaLinea.11.vb:272 (first seen in 025)
 CREATE TABLE Descuento_Venta_Proveedor (
+    Descuento_Fec_Actualizacion datetime NULL,
+    Categoria_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL,
     Prov_id bigint NULL,
@@ -853,6 +938,7 @@ GO
 
 -- TFacturaLinea.11.vb:110 (first seen in 025)
 CREATE TABLE Descuento_Venta_Sucursal (
+    Descuento_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Descuento_Id int NULL,
@@ -862,6 +948,7 @@ GO
 
 -- TFacturaLinea.11.vb:118
 CREATE TABLE Descuento_Venta_Tarjetas (
+    Descuento_Fec_Actualizacion datetime NULL,
     Tarjeta_Porc_Desc float NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
@@ -871,6 +958,9 @@ GO
 
 -- TFacturaLinea.12.vb:135 (first seen in 013)
 CREATE TABLE Descuento_Venta_Tipo_Cliente (
+    Descuento_Activo bit NULL,
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Tipo_Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL
@@ -879,6 +969,10 @@ GO
 
 -- TEnvioCorreo.vb:499 (first seen in 008)
 CREATE TABLE EsquemaEmail (
+    Email_Seccion varchar(255) NULL,
+    Email_Html varchar(255) NULL,
+    Email_Etiquetas varchar(255) NULL,
+    Email_Posicion int NULL,
     Email_Parametros varchar(255) NULL,
     Email_Tipo int NULL
 )
@@ -1152,6 +1246,8 @@ GO
 
 -- TFactura.4.vb:225
 CREATE TABLE Exp_Orden_Servicio_Par (
+    Servicio_Monto float NULL,
+    Servicio_Impuesto decimal(18,4) NULL,
     Servicio_Total float NULL,
     Emp_Id smallint NULL,
     CC_Id int NULL,
@@ -1206,6 +1302,14 @@ GO
 
 -- TFactura.11.vb:217
 CREATE TABLE Exp_SubOrden_Detalle_Par (
+    Detalle_Facturar decimal(18,4) NULL,
+    Detalle_Precio_Unit decimal(18,4) NULL,
+    Detalle_Precio_Original decimal(18,4) NULL,
+    Detalle_Cantidad_Picking float NULL,
+    Estatus_Picking varchar(255) NULL,
+    Usuario_Id_Picking varchar(255) NULL,
+    Detalle_Fec_Picking datetime NULL,
+    Detalle_Pedido_Sucursal int NULL,
     Suc_Id smallint NULL,
     Detalle_Pedido varchar(255) NULL,
     Emp_id smallint NULL,
@@ -1233,6 +1337,15 @@ GO
 
 -- TFactura.11.vb:235 (first seen in 025)
 CREATE TABLE Exp_Suborden_Encabezado_Par (
+    Suborden_Total int NULL,
+    Suborden_Fec_Activar datetime NULL,
+    Suborden_Fec_Despacho datetime NULL,
+    Suborden_Mov_Bodega int NULL,
+    Suborden_Mov_Id int NULL,
+    Suborden_Fec_Imprime datetime NULL,
+    Estatus_Picking varchar(255) NULL,
+    Usuario_Id_Picking varchar(255) NULL,
+    Suborden_Fec_Picking datetime NULL,
     Estatus_Id varchar(255) NULL,
     Emp_Id smallint NULL,
     CC_Id int NULL,
@@ -1243,6 +1356,15 @@ GO
 
 -- TFactura.11.vb:220
 CREATE TABLE Exp_Ubicacion (
+    CC_Id int NULL,
+    Zona_Id int NULL,
+    Ubicacion_Ecommerce bit NULL,
+    Ubicacion_Ultimo_CI varchar(255) NULL,
+    Ubicacion_Ultimo_RFC varchar(255) NULL,
+    Ubicacion_Fec_Actualizacion datetime NULL,
+    Latitud float NULL,
+    Longitud float NULL,
+    Ubicacion_eMail varchar(255) NULL,
     Ubicacion_Ultima_Orden int NULL,
     Emp_Id int NULL,
     Ubicacion_Id int NULL,
@@ -1407,6 +1529,7 @@ GO
 
 -- TFactura.27.vb:101
 CREATE TABLE Factura_Detalle_Serie (
+    Factura_Fecha datetime NULL,
     Emp_id smallint NULL,
     Tipodoc_id smallint NULL,
     Suc_id smallint NULL,
@@ -1465,6 +1588,8 @@ GO
 
 -- TFactura.30.vb:100
 CREATE TABLE Factura_Detalle_Servicio_Impuesto (
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL,
     Emp_Id smallint NULL,
     TipoDoc_id smallint NULL,
     Suc_Id smallint NULL,
@@ -1507,6 +1632,7 @@ GO
 
 -- TApartadoEncabezado.2.vb:298
 CREATE TABLE Factura_Observacion_Columna (
+    Observ_Columna_Fec_Actualizacion datetime NULL,
     Observ_Columna_Id int NULL,
     Observ_Columna_Nombre varchar(255) NULL,
     Observ_Id int NULL
@@ -1515,6 +1641,8 @@ GO
 
 -- TApartadoEncabezado.2.vb:242
 CREATE TABLE Factura_Observacion_Custom (
+    Observ_Activo bit NULL,
+    Observ_Custom_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     TipoDoc_id smallint NULL,
     Suc_Id smallint NULL,
@@ -1545,6 +1673,10 @@ GO
 
 -- TFacturaLinea.14.vb:58 (first seen in 008)
 CREATE TABLE Impuesto_Articulo (
+    Impuesto_Monto float NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Impuesto_Porcentaje float NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Articulo_id varchar(255) NULL,
     Impuesto_id int NULL
@@ -1553,6 +1685,7 @@ GO
 
 -- TFacturaLinea.2.vb:55
 CREATE TABLE Impuesto_Exento_Cliente (
+    Impuesto_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Impuesto_id int NULL,
     Cliente_id int NULL
@@ -1561,6 +1694,7 @@ GO
 
 -- TFacturaLinea.2.vb:60
 CREATE TABLE Impuesto_Exento_Tipo_Cliente (
+    Impuesto_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Impuesto_id int NULL,
     Tipo_id int NULL
@@ -1569,6 +1703,9 @@ GO
 
 -- TDevolucion.3.vb:134 (first seen in 008)
 CREATE TABLE Impuesto_Sucursal (
+    Impuesto_Aplica_Compra bit NULL,
+    Impuesto_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Impuesto_Id int NULL,
     Suc_Id smallint NULL,
@@ -1596,6 +1733,8 @@ GO
 
 -- TFacturaLinea.7.vb:45
 CREATE TABLE Inv_Posicion_Y (
+    Posicion_Y_Fec_Actualizacion datetime NULL,
+    Impresor_Id int NULL,
     Posicion_Y_Nombre int NULL,
     Emp_ID smallint NULL,
     Suc_Id smallint NULL,
@@ -1607,6 +1746,16 @@ GO
 
 -- TFacturaLinea.7.vb:48
 CREATE TABLE Inv_Posicion_Z (
+    Posicion_Z_Ocupada bit NULL,
+    Posicion_Z_Cubicaje float NULL,
+    Posicion_Z_Cubicaje_Ocupado float NULL,
+    Unidad_Id_Volumen int NULL,
+    Posicion_Z_Largo float NULL,
+    Posicion_Z_Ancho float NULL,
+    Posicion_Z_Alto float NULL,
+    Unidad_Id_Longitud int NULL,
+    Posicion_Z_Fec_Actualizacion datetime NULL,
+    Impresor_Id int NULL,
     Posicion_Z_Nombre int NULL,
     Emp_ID smallint NULL,
     Suc_Id smallint NULL,
@@ -1619,6 +1768,8 @@ GO
 
 -- TFacturaLinea.12.vb:22
 CREATE TABLE Laboratorio_Descuento_Venta (
+    Casa_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL,
     Laboratorio_Global bit NULL,
     Laboratorio_Monto float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
@@ -1643,6 +1794,8 @@ GO
 
 -- TFacturaLinea.12.vb:23
 CREATE TABLE Laboratorio_Descuento_Venta_Articulo (
+    Laboratorio_Fec_Actualizacion datetime NULL,
+    Laboratorio_Descuento_Venta_Articulo_Id int NULL,
     Laboratorio_Porcentaje float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Articulo_id varchar(255) NULL
@@ -1651,6 +1804,10 @@ GO
 
 -- TFacturaLinea.12.vb:33
 CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
+    Cadena_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL,
+    Aseguradora_Id int NULL,
+    Laboratorio_Descuento_Venta_Cadena_Id int NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Cliente_Id int NULL
 )
@@ -1658,6 +1815,16 @@ GO
 
 -- TSincronizacion.vb:1358 (first seen in 029)
 CREATE TABLE Marca_Comercial (
+    Marca_Nombre varchar(255) NULL,
+    Marca_Razon_Social varchar(255) NULL,
+    Marca_Identificacion varchar(255) NULL,
+    Marca_Direccion varchar(255) NULL,
+    Marca_Telefono varchar(255) NULL,
+    Marca_Email varchar(255) NULL,
+    Marca_Fec_Actualizacion datetime NULL,
+    Marca_Permiso_DGI varchar(255) NULL,
+    Marca_Logo_Path varchar(255) NULL,
+    Marca_Logo_Pie_Path varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Articulo_Activo_Venta bit NULL,
@@ -1668,6 +1835,8 @@ GO
 
 -- TFactura.Monedero.vb:35 (first seen in 015)
 CREATE TABLE Monedero_Bitacora_Acum (
+    Terminal_Id int NULL,
+    Bitacora_Fecha_Aplicacion datetime NULL,
     Bitacora_Id bigint NULL,
     Emp_Id int NULL,
     TipoDoc_Id smallint NULL,
@@ -1682,6 +1851,8 @@ GO
 
 -- TFacturaLinea.15.vb:168
 CREATE TABLE Monedero_Plan_Articulo_Excluido (
+    Monedero_Plan_Art_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Monedero_id int NULL,
     Articulo_Id varchar(255) NULL
@@ -1690,6 +1861,8 @@ GO
 
 -- TFacturaLinea.15.vb:161
 CREATE TABLE Monedero_Plan_Articulos (
+    Monedero_Fec_Actualizacion datetime NULL,
+    Monedero_Plan_Articulos datetime NULL,
     Emp_id smallint NULL,
     Monedero_id int NULL,
     Articulo_id varchar(255) NULL,
@@ -1699,6 +1872,8 @@ GO
 
 -- TFacturaLinea.15.vb:40
 CREATE TABLE Monedero_Plan_Categorias (
+    Monedero_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Monedero_Id int NULL,
     Monedero_Porcentaje varchar(255) NULL,
@@ -1712,6 +1887,7 @@ GO
 
 -- TFacturaLinea.15.vb:154
 CREATE TABLE Monedero_Plan_Sucursal (
+    Monedero_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Monedero_id int NULL,
     Suc_id smallint NULL
@@ -1720,6 +1896,8 @@ GO
 
 -- TFacturaLinea.14.vb:105
 CREATE TABLE Promocion_Cupon (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Cliente_Id int NULL,
     Promocion_Cupon_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Cupon_Tipo varchar(255) NULL,
@@ -1742,6 +1920,8 @@ GO
 
 -- TFacturaLinea.14.vb:135
 CREATE TABLE Promocion_Cupon_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Articulo_Id varchar(255) NULL,
     Promocion_Cupon_Descuento float NULL,
     Promocion_Cupon_Porcentaje float NULL,
@@ -1755,6 +1935,9 @@ GO
 
 -- TFacturaLinea.12.vb:215
 CREATE TABLE Promocion_Cupon_Cliente (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Cliente_Nombre varchar(255) NULL,
     Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL
@@ -1763,6 +1946,7 @@ GO
 
 -- TFacturaLinea.14.vb:132
 CREATE TABLE Promocion_Cupon_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL,
     Suc_Id smallint NULL
@@ -1779,6 +1963,14 @@ GO
 
 -- TFacturaLinea.14.vb:10
 CREATE TABLE Promocion_Diaria (
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
     Promocion_id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Precio float NULL,
@@ -1793,6 +1985,8 @@ GO
 
 -- TFacturaLinea.14.vb:27
 CREATE TABLE Promocion_Diaria_Sucursal (
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Suc_id smallint NULL,
     Promocion_id int NULL
@@ -1801,6 +1995,7 @@ GO
 
 -- TFacturaLinea.13.vb:23
 CREATE TABLE Promocion_Patrocinador (
+    Promocion_Fec_Actualizacion datetime NULL,
     Promocion_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Cantidad_Cupones float NULL,
@@ -1825,6 +2020,7 @@ GO
 
 -- TFacturaLinea.13.vb:56
 CREATE TABLE Promocion_Patrocinador_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Promocion_Id int NULL,
     Articulo_Id varchar(255) NULL
@@ -1833,6 +2029,7 @@ GO
 
 -- TFacturaLinea.13.vb:52
 CREATE TABLE Promocion_Patrocinador_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Promocion_Id int NULL
@@ -1841,6 +2038,8 @@ GO
 
 -- TFacturaLinea.13.vb:109
 CREATE TABLE Promocion_Reglamento (
+    Promocion_Orden int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
     Promocion_Id int NULL,
     Emp_id smallint NULL
 )
@@ -1848,6 +2047,14 @@ GO
 
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
@@ -1867,6 +2074,8 @@ GO
 
 -- TFacturaLinea.13.vb:184
 CREATE TABLE Promocion_Volumen_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
     Articulo_id varchar(255) NULL
@@ -1875,6 +2084,8 @@ GO
 
 -- TFacturaLinea.13.vb:292
 CREATE TABLE Promocion_Volumen_Cliente (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Cliente_Id int NULL
@@ -1883,6 +2094,9 @@ GO
 
 -- TFacturaLinea.13.vb:177
 CREATE TABLE Promocion_Volumen_Rango (
+    Rango_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
     Rango_Cantidad float NULL,
@@ -1893,6 +2107,8 @@ GO
 
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Promocion_Id int NULL
@@ -1901,6 +2117,9 @@ GO
 
 -- TFacturaLinea.13.vb:317
 CREATE TABLE Promocion_Volumen_Tipo_Cliente (
+    Promocion_Activo bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Tipo_Cliente_Id int NULL
@@ -1909,6 +2128,10 @@ GO
 
 -- TFacturaLinea.16.vb:227
 CREATE TABLE PV_Alerta_Articulo (
+    PV_Alerta_Articulo_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Articulo_Id int NULL,
+    Emp_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL,
     PV_Alerta_Id int NULL,
     Articulo_Id varchar(255) NULL
 )
@@ -1916,6 +2139,9 @@ GO
 
 -- TFacturaLinea.16.vb:225
 CREATE TABLE PV_Alerta_Sucursal (
+    PV_Alerta_Sucursal_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Sucursal_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL,
     PV_Alerta_Id int NULL,
     Sucursal_Id int NULL
 )
@@ -1961,6 +2187,8 @@ GO
 
 -- TFactura.29.vb:120 (first seen in 013)
 CREATE TABLE PV_Lista_Precios_Clientes (
+    Cliente_Estado varchar(255) NULL,
+    Cliente_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     ListaP_Id int NULL,
     Cliente_Id int NULL
@@ -1969,6 +2197,8 @@ GO
 
 -- TFacturaLinea.2.vb:375 (first seen in 012)
 CREATE TABLE Pv_Prefactura_Web (
+    Cantidad float NULL,
+    Fecha_Inicio datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Usuario_Id int NULL,
@@ -2247,6 +2477,9 @@ GO
 
 -- TDevolucion.2.vb:172 (first seen in 025)
 CREATE TABLE PV_Servicio_Impuesto (
+    SI_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Impuesto_Nombre varchar(255) NULL,
     Emp_Id smallint NULL,
     Servicio_Id int NULL,
     Impuesto_Id int NULL
@@ -2255,6 +2488,8 @@ GO
 
 -- TFacturaLinea.16.vb:202
 CREATE TABLE PV_Tipo_Alerta (
+    PV_Tipo_Alerta_Activa bit NULL,
+    PV_Tipo_Alerta_Fec_Actualizacion datetime NULL,
     PV_Tipo_Alerta_Id int NULL,
     Emp_Id smallint NULL,
     PV_Tipo_Alerta_Prioridad varchar(255) NULL,
@@ -2383,6 +2618,10 @@ GO
 
 -- TOperacionCaja.9.vb:179 (first seen in 025)
 CREATE TABLE Tarjeta (
+    Tarjeta_Activa bit NULL,
+    Tarjeta_Fec_Actualizacion datetime NULL,
+    Codigo_Interfaz varchar(255) NULL,
+    Tarjeta_Porcentaje float NULL,
     Emp_id smallint NULL,
     Tarjeta_id int NULL,
     Tarjeta_Nombre varchar(255) NULL
@@ -2682,6 +2921,7 @@ GO
 
 -- TApartado.vb:1306
 CREATE TABLE Ticket_Detalle_Serie (
+    Factura_Fecha datetime NULL,
     Emp_id smallint NULL,
     Tipodoc_id smallint NULL,
     Suc_id smallint NULL,
@@ -2770,6 +3010,7 @@ GO
 
 -- TRetiroCaja.vb:363
 CREATE TABLE Tipo_Gasto_X_Sucursal (
+    TGS_Fec_Actualizacion datetime NULL,
     TGS_MontoMaximo float NULL,
     Emp_Id smallint NULL,
     TipoGasto_Id int NULL,
@@ -2791,6 +3032,13 @@ GO
 
 -- TDashboardData.4.vb:340 (first seen in 025)
 CREATE TABLE Tipo_Mov_Inventario (
+    Tipo_Nombre varchar(255) NULL,
+    Tipo_Estadistica bit NULL,
+    Tipo_Tipo_Movimiento int NULL,
+    Tipo_InterBodega bit NULL,
+    Tipo_Suma_Inventario bit NULL,
+    Tipo_Fec_Actualizacion datetime NULL,
+    Tipo_Activo bit NULL,
     Emp_Id smallint NULL,
     Tipo_Id int NULL,
     Tipo_Mov_Merma varchar(255) NULL
@@ -2799,6 +3047,10 @@ GO
 
 -- TPreventa.10.vb:24 (first seen in 025)
 CREATE TABLE Unidad (
+    Unidad_Nombre varchar(255) NULL,
+    Unidad_Tipo varchar(255) NULL,
+    Unidad_Default bit NULL,
+    Unidad_Fec_Actualizacion datetime NULL,
     Unidad_Simbolo varchar(255) NULL,
     Emp_Id smallint NULL,
     Unidad_Id int NULL
@@ -2807,6 +3059,7 @@ GO
 
 -- TSincronizacion.vb:1792
 CREATE TABLE Video_Programa_x_Sucursal (
+    Video_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Programa_Id int NULL,
     Suc_Id smallint NULL
@@ -2876,7 +3129,7 @@ BEGIN
     DECLARE @Z int
     IF NOT EXISTS (SELECT 1 FROM Caja_Cierre WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
                       AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0)
-        RAISERROR('No hay cierres de caja pendientes de cierre Z', 16, 1)
+        THROW 50000, 'No hay cierres de caja pendientes de cierre Z', 1;
     ELSE
     BEGIN
         SELECT @Z = ISNULL(MAX(Cierre_id), 0) + 1 FROM Caja_Cierre_Z WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id

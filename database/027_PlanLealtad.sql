@@ -14,6 +14,16 @@ GO
 -- Tables the code of this part (and its 015 facade methods) reads or writes.
 -- TLealtad.vb:405 (first seen in 015)
 CREATE TABLE Exp_Orden_Pago_Par (
+    Pago_Id int NULL,
+    Pago_Fecha datetime NULL,
+    Pago_Numero varchar(255) NULL,
+    Pago_Descripcion varchar(255) NULL,
+    Pago_Aprovacion varchar(255) NULL,
+    Moneda_Id int NULL,
+    MonederoTarj_Id varchar(255) NULL,
+    Tarjeta_id int NULL,
+    Pago_Total_Moneda decimal(18,4) NULL,
+    Pago_Total_Tipo_Cambio decimal(18,4) NULL,
     Pago_Orden_Id_Interfaz varchar(255) NULL,
     Emp_Id smallint NULL,
     CC_Id int NULL,
