@@ -159,6 +159,8 @@ GO
 -- Layaways (020 TApartado, TApartadoEncabezado): the layaway header as the invoice header is
 -- written, and the layaway balance.
 CREATE TABLE Apartado_Encabezado (
+    Factura_Costo_Bonificacion float NULL,
+    Asiento_id int NULL,
     Factura_Servicios float NULL,
     Factura_Descuento_FP int NULL,
     Factura_Descuento_Tarjeta_FP int NULL,

@@ -477,3 +477,11 @@ CREATE TABLE Promocion_Termino_Condicion (
     Termino_Fec_Actualizacion datetime NULL
 )
 GO
+-- Tablas_Maestras.vb:223
+CREATE TABLE Eco_Venta_Historial_Estado (
+    Venta_Id int NULL,
+    Venta_Estado varchar(10) NULL,
+    Estado_Fecha datetime NULL,
+    Estado_Comentario varchar(500) NULL
+)
+GO

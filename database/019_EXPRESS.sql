@@ -101,6 +101,7 @@ GO
 -- TRepartidor (Repartidor_Asignado_Orden, Repartidor_En_Orden) read; the order classes of other
 -- parts add theirs with ALTER TABLE.
 CREATE TABLE Exp_Orden_Encabezado_Par (
+    Orden_Tipo_Entrega varchar(10) NULL,
     Orden_Fec_Factura datetime NULL,
     Orden_Usuario_Factura varchar(255) NULL,
     Orden_Fec_Terminada datetime NULL,

@@ -3,6 +3,7 @@
 -- (TParametrosGeneral.Load).
 
 CREATE TABLE Parametro_Generales (
+    Nivel varchar(100) NULL,
     Parametro_Nombre varchar(100) NOT NULL PRIMARY KEY,
     Parametro_Valor varchar(max) NULL
 )
@@ -3063,6 +3064,13 @@ CREATE TABLE Video_Programa_x_Sucursal (
     Emp_Id smallint NULL,
     Programa_Id int NULL,
     Suc_Id smallint NULL
+)
+GO
+
+-- TEnvioCorreo.vb:529
+CREATE TABLE EsquemaEmail_ParametroSQL (
+    Email_Parametro_ID varchar(100) NULL,
+    Email_Parametro_Query varchar(max) NULL
 )
 GO
 

@@ -3,6 +3,7 @@
 -- answer back to (Ticket_* first, then Factura_*), with the columns 021 selects, updates and
 -- joins on; the rest of these tables belongs to the invoicing part (020).
 CREATE TABLE Ticket_Encabezado (
+    Asiento_id int NULL,
     Factura_Apartado_Id int NULL,
     Factura_Devolucion_Efectivo float NULL,
     Emp_Id int NOT NULL,
@@ -29,6 +30,7 @@ CREATE TABLE Ticket_Encabezado (
 )
 GO
 CREATE TABLE Factura_Encabezado (
+    Asiento_id int NULL,
     Factura_Apartado_Id int NULL,
     Factura_Devolucion_Efectivo float NULL,
     Factura_Descuento_FP int NULL,

@@ -299,7 +299,7 @@ Partial Public Class TFactura
             objSql.Selected(New AccesoDatos.TField("Factura_Costo_Dolar"))
             objSql.Selected(New AccesoDatos.TField("Factura_Cedi"))
             objSql.Selected(New AccesoDatos.TField("PreFactura_id"))
-            objSql.Selected(New AccesoDatos.TField("Factura_Servicis"))
+            objSql.Selected(New AccesoDatos.TField("Factura_Servicios"))
             objSql.Selected(New AccesoDatos.TField("Factura_Costo_Bonificacion"))
             objSql.Selected(New AccesoDatos.TField("Asiento_id"))
             objSql.Selected(New AccesoDatos.TField("Factura_Apartado_Id"))
