@@ -54,3 +54,38 @@ CREATE TABLE Sincroniza_Transacciones (
     Tabla_Orden int NULL
 )
 GO
+
+-- TSincroniza.ConvierteCadena: the text given, as the bytes the caller reads back as ASCII.
+CREATE PROCEDURE dbo.Convierte_Cadena @Cadena varchar(max)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT CAST(@Cadena AS varbinary(max)) AS Cadena
+END
+GO
+
+-- TSincroniza (structures of the synchronised tables): a table's columns in their order, joined by
+-- '¤' (only those of the comma separated list @Columnas when one is given), the row layout the
+-- branch reads the table's records with.
+CREATE PROCEDURE dbo.Sinc_Genera_Estructuras @Tabla varchar(128), @Columnas varchar(4000) = ''
+AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Cadena varchar(max)
+    DECLARE @Posicion int
+    DECLARE @Columna varchar(128)
+    SET @Cadena = ''
+    SELECT @Posicion = MIN(ORDINAL_POSITION) FROM INFORMATION_SCHEMA.COLUMNS
+    WHERE LOWER(TABLE_NAME) = LOWER(@Tabla)
+      AND (@Columnas IS NULL OR @Columnas = '' OR LOWER(COLUMN_NAME) IN (SELECT LOWER(LTRIM(RTRIM(value))) FROM STRING_SPLIT(@Columnas, ',')))
+    WHILE @Posicion IS NOT NULL
+    BEGIN
+        SELECT @Columna = COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE LOWER(TABLE_NAME) = LOWER(@Tabla) AND ORDINAL_POSITION = @Posicion
+        SET @Cadena = CASE WHEN @Cadena = '' THEN @Columna ELSE CONCAT(@Cadena, '¤', @Columna) END
+        SELECT @Posicion = MIN(ORDINAL_POSITION) FROM INFORMATION_SCHEMA.COLUMNS
+        WHERE LOWER(TABLE_NAME) = LOWER(@Tabla) AND ORDINAL_POSITION > @Posicion
+          AND (@Columnas IS NULL OR @Columnas = '' OR LOWER(COLUMN_NAME) IN (SELECT LOWER(LTRIM(RTRIM(value))) FROM STRING_SPLIT(@Columnas, ',')))
+    END
+    SELECT @Cadena AS Estructura
+END
+GO

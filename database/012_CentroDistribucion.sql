@@ -461,7 +461,8 @@ GO
 -- road (guide applied), NO not dispatched. The quantity dispatched is the audited one once audited.
 
 -- TDespacho.List: the CEDI monitor, dispatches of the CEDI prepared in the period (both dates whole
--- days), optionally of one state, customer and preparer.
+-- days; 1900-01-01, as the handheld sends them, leaves that end open), optionally of one state,
+-- customer and preparer.
 CREATE PROCEDURE dbo.Inv_Despacho_List @Emp_Id int, @CEDI_Id int, @Fecha_Desde datetime, @Fecha_Hasta datetime,
     @Estado varchar(2) = NULL, @Cliente_Id bigint = NULL, @Usuario_Id int = NULL
 AS
@@ -471,11 +472,13 @@ BEGIN
            A.Cliente_Id, A.Desp_Tipo, A.Desp_Estado, A.Desp_Estado_Despacho, A.Desp_Original_Lineas,
            A.Desp_Original_Cantidad, A.Desp_Despachado_Lineas, A.Desp_Despachado_Cantidad, A.Desp_Total,
            A.Desp_Fecha_Prepara, A.Desp_Fecha_Auditoria, A.Desp_Fecha_Aplicado, A.Desp_Impreso,
-           A.Desp_Usuario_Despacha, A.Desp_Comentario
+           A.Desp_Usuario_Despacha, A.Desp_Comentario, ISNULL(C.Cliente_Nombre, '') AS Cliente_Nombre
     FROM Inv_Despacho_Encabezado A
     LEFT JOIN Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Suc_Id = A.Suc_Id
+    LEFT JOIN Cliente C ON C.Emp_Id = A.Emp_Id AND C.Cliente_Id = A.Cliente_Id
     WHERE A.Emp_Id = @Emp_Id AND A.CEDI_Id = @CEDI_Id
-      AND A.Desp_Fecha_Prepara >= @Fecha_Desde AND A.Desp_Fecha_Prepara < DATEADD(day, 1, @Fecha_Hasta)
+      AND (@Fecha_Desde <= '19000101' OR A.Desp_Fecha_Prepara >= @Fecha_Desde)
+      AND (@Fecha_Hasta <= '19000101' OR A.Desp_Fecha_Prepara < DATEADD(day, 1, @Fecha_Hasta))
       AND (@Estado IS NULL OR @Estado = '' OR A.Desp_Estado = @Estado)
       AND (@Cliente_Id IS NULL OR @Cliente_Id = 0 OR A.Cliente_Id = @Cliente_Id)
       AND (@Usuario_Id IS NULL OR @Usuario_Id = 0 OR A.Desp_Usuario_Despacha = @Usuario_Id)

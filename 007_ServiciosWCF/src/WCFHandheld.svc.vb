@@ -447,7 +447,7 @@ Public Class WCFHandheld
 
         Dim vRes As String = ""
 
-        vTInventario.Despacho_Aplicar(vTicket, vEmpresa, vCedi_Id, vBodegaCedi, vSucursal, vPedidoId, vSubPedidoId, 0)
+        vTInventario.Despacho_Aplicar(vTicket, vEmpresa, vCedi_Id, vSucursal, vPedidoId, vSubPedidoId, 0, 0)
 
         Return vRes
     End Function
