@@ -4,7 +4,7 @@
 -- TDespachoTiempo and TGuia read and write them.
 
 CREATE TABLE Inv_Despacho_Encabezado (
-    Desp_Facturado bit NULL, Desp_Transporte_Fecha datetime NULL, Consecutivo int NULL, Desp_Tiempo_Preparacion int NULL, Prov_Distribuye bit NULL, Desp_Transporte bit NULL, Asiento_Id int NULL, Desp_Fecha_Conteo datetime NULL,
+    Desp_Facturado bit NULL, Desp_Transporte_Fecha datetime NULL, Consecutivo int NULL, Desp_Tiempo_Preparacion int NULL, Prov_Distribuye bit NULL, Desp_Transporte bit NULL, Asiento_Id int NOT NULL DEFAULT 0, Desp_Fecha_Conteo datetime NULL,
     Emp_Id int NOT NULL,
     CEDI_Id int NOT NULL,
     Suc_Id int NOT NULL,

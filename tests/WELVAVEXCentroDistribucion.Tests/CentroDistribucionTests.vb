@@ -124,6 +124,19 @@ Public Class PreparacionTests
             Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM Inv_Despacho_Tiempo WHERE Emp_Id = @p0", vEmpresa)))
         Next
     End Sub
+
+    <Fact>
+    Public Sub Finalizar_la_preparacion_cierra_el_subpedido_con_su_hora_y_su_tiempo()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AP", "NO", 0)
+        Assert.Equal("", Tiempo(vEmpresa, "IN", 5).Insertar_Estado_Sin_Autenticar())
+
+        Assert.Equal("", Tiempo(vEmpresa, "FI", 5).Insertar_Estado_Sin_Autenticar())
+
+        Assert.Equal("FI", CStr(Escalar("SELECT Desp_Estado_Despacho FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(Today, CDate(Escalar("SELECT Desp_Fecha_Fin_Preparado FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)).Date)
+        Assert.InRange(CInt(Escalar("SELECT Desp_Tiempo_Preparacion FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)), 0, 1)
+    End Sub
 End Class
 
 ''' <summary>Transport guides (TGuia) and the dispatches they carry.</summary>
@@ -257,6 +270,27 @@ Public Class DespachoAplicarTests
         ' A second apply finds it applied and moves nothing.
         Assert.False(Despacho_Clave(vEmpresa).Aplicar(0))
         Assert.Equal(7.0, Existencia_CEDI(vEmpresa))
+    End Sub
+
+    <Fact>
+    Public Sub No_despachar_uno_aplicado_devuelve_lo_despachado_al_CEDI_y_activarlo_lo_deja_preparado()
+        Dim vEmpresa = Empresa_Nueva()
+        Despacho(vEmpresa, "AU", "FI", 5)
+        Escalar("UPDATE Inv_Despacho_Detalle SET Detalle_Cantidad_Auditada = 3, Detalle_Estado = 'AU' WHERE Emp_Id = @p0", vEmpresa)
+        Existencias(vEmpresa)
+        Assert.True(Despacho_Clave(vEmpresa).Aplicar(0))
+
+        Dim vNoDespachar = Despacho_Clave(vEmpresa)
+        Assert.True(vNoDespachar.NoDespachar(7), vNoDespachar.MSG_Error)
+        Assert.Equal("NO", CStr(Escalar("SELECT Desp_Estado FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(10.0, Existencia_CEDI(vEmpresa))
+        Assert.Equal(0.0, Transito(vEmpresa))
+
+        Dim vActivar = Despacho_Clave(vEmpresa)
+        vActivar.Col.Usuario_Activa = 7
+        Assert.True(vActivar.Activar(), vActivar.MSG_Error)
+        Assert.Equal("PR", CStr(Escalar("SELECT Desp_Estado FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(7, CInt(Escalar("SELECT Desp_Usuario_Activa FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
     End Sub
 End Class
 
