@@ -179,7 +179,7 @@ CREATE TABLE INV_Cola_Despacho_Fact (
     Cliente_id int NULL,
     Cola_TipoDoc int NULL,
     Cola_Estado int NULL,
-    Consecutivo int NULL,
+    Consecutivo bigint IDENTITY(1,1) NOT NULL,
     Cola_SubDoc int NULL
 )
 GO
