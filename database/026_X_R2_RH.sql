@@ -221,3 +221,5 @@ BEGIN
         + ISNULL((SELECT Descripcion FROM PL_Oficinas WHERE Empresa = @Empresa AND Area = @Area AND Depto = @Depto AND Seccion = @Seccion AND id = @Oficina), ''))
 END
 GO
+ALTER TABLE PL_Empleados ADD Permite_Solicitud_Horas_Extra bit NULL
+GO
