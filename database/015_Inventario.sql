@@ -174,6 +174,8 @@ CREATE TABLE Bodega (
     Emp_Id int NOT NULL, Suc_Id int NOT NULL, Bodega_Id int NOT NULL, Bodega_Nombre varchar(255) NULL, Bodega_Email varchar(255) NULL,
     Bodega_Responsable varchar(255) NULL, Bodega_Default_Apartado bit NULL, Bodega_Default_Facturacion bit NULL,
     Bodega_Existencia_Disponible bit NULL, Bodega_Conversion_Automatica_Hijos_Padres bit NULL, Bodega_Fec_Actualizacion datetime NULL,
+    Prov_Id int NULL,
+    Prov_Nombre varchar(200) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id)
 )
 GO

@@ -697,7 +697,8 @@ CREATE TABLE Cliente_Frecuente (
     CF_Punto_Minimo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_Fecha_inicial datetime NULL,
-    CF_Fecha_final datetime NULL
+    CF_Fecha_final datetime NULL,
+    CF_Nombre varchar(200) NULL
 )
 GO
 
@@ -722,7 +723,8 @@ GO
 CREATE TABLE Cliente_Frecuente_Tarjeta (
     Emp_Id smallint NULL,
     CF_id int NULL,
-    CF_Tarjeta_Id varchar(255) NULL
+    CF_Tarjeta_Id varchar(255) NULL,
+    CF_Tarjeta_Nombre varchar(200) NULL
 )
 GO
 
@@ -748,7 +750,12 @@ GO
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
     Afiliado_Saldo float NULL,
-    Convenio_Afiliado_Id int NULL
+    Convenio_Afiliado_Id int NULL,
+    Afiliado_Activo int NULL,
+    Afiliado_Nombre varchar(200) NULL,
+    Afiliado_Numero_Carne varchar(200) NULL,
+    Convenio_Id int NULL,
+    Parentesco_Id int NULL
 )
 GO
 
@@ -1177,7 +1184,7 @@ CREATE TABLE Exp_Suborden_Detalle (
     Suc_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
     Detalle_Pedido varchar(255) NULL,
-    Detalle_Facturar bit NULL,
+    Detalle_Facturar decimal(18,4) NULL,
     Detalle_Precio_Unit float NULL,
     Detalle_Precio_Original float NULL,
     PV_Alerta_Id int NULL,
@@ -1259,7 +1266,8 @@ CREATE TABLE Exp_Ubicacion (
     Ubicacion_Codigo_Postal varchar(255) NULL,
     Ubicacion_Principal bit NULL,
     Ubicacion_Telefono varchar(255) NULL,
-    Ubicacion_Direccion_Id int NULL
+    Ubicacion_Direccion_Id int NULL,
+    CC_Id int NULL
 )
 GO
 

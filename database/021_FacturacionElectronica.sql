@@ -191,6 +191,7 @@ CREATE TABLE Factura_Detalle (
     Detalle_Descuento_Monto float NULL,
     Detalle_Impuesto_Monto float NULL,
     Detalle_Impuesto_Porc float NULL,
+    Detalle_Desc_Financiero_Monto float NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id)
 )
 GO

@@ -1479,7 +1479,8 @@ CREATE TABLE Estadistica_Vta_Dia_Articulo (
     Estadistica_Apartados varchar(200) NULL,
     Estadistica_Cant_Devueltos float NULL,
     Estadistica_Costo_Dolar float NULL,
-    Estadistica_Fec_Ult_Actualizacion datetime NULL
+    Estadistica_Fec_Ult_Actualizacion datetime NULL,
+    Estadistica_Cantidad_Lineas_Vta float NULL
 )
 GO
 -- Estadistica_Vta_Mes_Articulo: first read at TOrdenLocal.10.vb.

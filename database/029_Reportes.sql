@@ -104,7 +104,8 @@ CREATE TABLE Estadistica_Vta_Dia_Categoria (
     Fecha_ID datetime NULL,
     Emp_Id int NULL,
     Suc_id int NULL,
-    Categoria_Id int NULL
+    Categoria_Id int NULL,
+    Suc_Nombre varchar(200) NULL
 )
 GO
 -- Estadistica_Vta_Dia_Depto (TRepFact_VentasXDepartamentoGraf.vb:28).
