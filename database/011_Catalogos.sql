@@ -148,9 +148,9 @@ CREATE TABLE Articulo (
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
     Articulo_Fec_Inclusion datetime NULL,
     Articulo_Proveedor_Principal varchar(200) NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id),
     Equivalente_Id varchar(255) NULL,
-    Grupo_Obs_ID int NULL
+    Grupo_Obs_ID int NULL,
+    PRIMARY KEY (Emp_Id, Articulo_Id)
 )
 GO
 CREATE TABLE Articulo_Info (
@@ -546,6 +546,7 @@ CREATE FUNCTION dbo.FN_Seg_EmpCadSuc_x_Usuario(@Usuario_Id int) RETURNS TABLE AS
     WHERE U.Usuario_Id = @Usuario_Id
 )
 
+GO
 -- Catalogos tables of 011 the catalog classes read and write (columns as the code names them).
 -- 011_WELVAVEXCatalogos/src/TAfiliadoParentesco.vb:44
 CREATE TABLE Afiliado_Parentesco (
@@ -1183,7 +1184,7 @@ CREATE TABLE Chat_Sincroniza_Tablas (
 GO
 -- 011_WELVAVEXCatalogos/src/TSincronizacionTablas.vb:387
 CREATE TABLE Chat_Sincroniza_Tablas_Sucursal (
-    Tabla_Fec_Sincroniza varchar(255) NULL,
+    Tabla_Fec_Sincroniza datetime NULL,
     Emp_Id int NULL,
     Suc_Id int NULL,
     Tabla_Nombre varchar(255) NULL,
@@ -2653,12 +2654,12 @@ CREATE PROCEDURE dbo.Activa_Resolucion_Sucursal @Emp_Id int, @Suc_Id int, @SubDo
     @Resolucion_Doc_Final bigint = NULL, @Resolucion_Tipo_Comprobante_FE varchar(255) = NULL,
     @Resolucion_Establecimiento int = NULL, @Resolucion_Punto_Emision int = NULL AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Detalle_Id int
     SELECT @Detalle_Id = MIN(Detalle_Id) FROM Sucursal_Resolucion
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo
       AND Resolucion_Estado = 'PE' AND (Resolucion_Fec_Vencimiento IS NULL OR Resolucion_Fec_Vencimiento > GETDATE())
-    IF @Detalle_Id IS NULL RETURN
+    IF @Detalle_Id IS NULL RETURN;
     UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'IN', Fec_Ult_Actualizacion = GETDATE()
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND SubDoc_Tipo_Consecutivo = @SubDoc_Tipo_Consecutivo AND Resolucion_Estado = 'AC'
     UPDATE Sucursal_Resolucion SET Resolucion_Estado = 'AC', Fec_Ult_Actualizacion = GETDATE(),
@@ -2671,7 +2672,7 @@ GO
 CREATE PROCEDURE dbo.AXB_Conjunto_Articulos @Emp_Id int, @Suc_Id varchar(50), @Bodega_Id varchar(50),
     @Articulos varchar(max), @Suc_Destino varchar(50), @Bodega_Destino varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Articulo_Id, A.Articulo_Nombre, ISNULL(O.AxB_Existencia, 0) AS Existencia_Origen,
         ISNULL(D.AxB_Existencia, 0) AS Existencia_Destino,
         CASE WHEN D.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe_Destino
@@ -2684,25 +2685,25 @@ BEGIN
     ORDER BY A.Articulo_Id
 END
 GO
--- Cambio_Precios_Equivalentes (TArticuloXSucursal.AXS_Conjunto_Articulos): for the listed articles, the
--- articles equivalent to them (same Equivalente_Id) with their prices at the branch, so a price change
--- can reach them too.
+-- Cambio_Precios_Equivalentes (TArticuloXSucursal.AXS_Conjunto_Articulos): the listed codes, an equivalent
+-- code read as its article (Articulo_Equivalente), with the article's name, cost and prices at the branch.
 CREATE PROCEDURE dbo.Cambio_Precios_Equivalentes @Emp_Id int, @Suc_Id varchar(50), @Articulos varchar(max) AS
 BEGIN
-    SET NOCOUNT ON
-    SELECT DISTINCT E.Articulo_Id AS Articulo_Origen, Q.Articulo_Id, Q.Equivalente_Id, S.AxS_Precio1, S.AxS_Precio2,
-        S.AxS_Precio3, S.AxS_Precio4, S.AxS_Precio5, S.AxS_Precio6
-    FROM Articulo_Equivalente E
-    INNER JOIN Articulo_Equivalente Q ON Q.Emp_Id = E.Emp_Id AND Q.Equivalente_Id = E.Equivalente_Id AND Q.Articulo_Id <> E.Articulo_Id
-    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = Q.Emp_Id AND S.Articulo_Id = Q.Articulo_Id AND S.Suc_Id = CAST(@Suc_Id AS int)
-    WHERE E.Emp_Id = @Emp_Id AND E.Articulo_Id IN (SELECT LTRIM(RTRIM(value)) FROM STRING_SPLIT(@Articulos, ','))
+    SET NOCOUNT ON;
+    SELECT L.Codigo, S.Articulo_Id, A.Articulo_Nombre, S.AxS_Costo_Actual, S.AxS_Precio1, S.AxS_Precio2, S.AxS_Precio3,
+        S.AxS_Precio4, S.AxS_Precio5, S.AxS_Precio6
+    FROM (SELECT DISTINCT LTRIM(RTRIM(value)) AS Codigo FROM STRING_SPLIT(@Articulos, ',')) L
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = @Emp_Id AND S.Suc_Id = CAST(@Suc_Id AS int)
+        AND S.Articulo_Id = ISNULL((SELECT MAX(E.Articulo_Id) FROM Articulo_Equivalente E
+            WHERE E.Emp_Id = @Emp_Id AND E.Equivalente_Id = L.Codigo), L.Codigo)
+    LEFT JOIN Articulo A ON A.Emp_Id = S.Emp_Id AND A.Articulo_Id = S.Articulo_Id
 END
 GO
 -- Inv_Ajuste_Costo_Verifica_Articulos (TArticuloXSucursal.AXS_Verifica_Articulos_Ajuste_Costos): the listed
 -- articles with their costs at the branch; Existe = 0 for an article the branch does not carry.
 CREATE PROCEDURE dbo.Inv_Ajuste_Costo_Verifica_Articulos @Emp_Id int, @Suc_Id int, @Articulos varchar(max) AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT L.Articulo_Id, A.Articulo_Nombre, ISNULL(S.AxS_Costo_Actual, 0) AS AxS_Costo_Actual,
         ISNULL(S.AxS_Costo_Actual_Dolar, 0) AS AxS_Costo_Actual_Dolar, ISNULL(S.AxS_Ultimo_Costo, 0) AS AxS_Ultimo_Costo,
         CASE WHEN S.Articulo_Id IS NULL THEN 0 ELSE 1 END AS Existe
@@ -2716,9 +2717,8 @@ GO
 -- warehouse its parent is, with the parent's prices when it has none.
 CREATE PROCEDURE dbo.CU_Asociar_Articulo @Emp_Id int, @Codigo_Padre varchar(50), @Articulo_Id varchar(50) AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4,
-        AxS_Precio5, AxS_Precio6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5, AxS_Precio6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
     SELECT P.Emp_Id, P.Suc_Id, @Articulo_Id, P.AxS_Precio1, P.AxS_Precio2, P.AxS_Precio3, P.AxS_Precio4, P.AxS_Precio5,
         P.AxS_Precio6, P.AxS_Costo_Actual, P.AxS_Activo_Venta, GETDATE()
     FROM Articulo_x_Sucursal P
@@ -2737,7 +2737,7 @@ GO
 CREATE PROCEDURE dbo.CU_Asociar_Articulos_Variables @Emp_Id int, @Articulo_Base varchar(50), @Articulo_Variable varchar(50),
     @Caracteristicas bit, @Frecuentes bit AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     IF @Caracteristicas = 1
         INSERT INTO Caracteristica_x_Articulo (Emp_Id, Articulo_Id, CaracterSubGrupoDet_Id, Usuario_Id, Fecha_Ultima_Actualizacion)
         SELECT B.Emp_Id, @Articulo_Variable, B.CaracterSubGrupoDet_Id, B.Usuario_Id, GETDATE() FROM Caracteristica_x_Articulo B
@@ -2757,10 +2757,8 @@ GO
 CREATE PROCEDURE dbo.CU_Actualizar_Catalogo_Agencia_Proveedor @Emp_Id int, @Prov_Id int, @Agencia_Origen_Id int,
     @Agencia_Destino_Id int AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo, AxPA_Bonificacion_Monto,
-        AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Desc_Comercial, AxPA_Desc_Financiero, AxPA_Disponible,
-        AxPA_Factor_Empaque, AxPA_Fec_Actualizacion, AxPA_Parte, AxPA_Precio_Maximo)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Costo, AxPA_Bonificacion_Monto, AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Desc_Comercial, AxPA_Desc_Financiero, AxPA_Disponible, AxPA_Factor_Empaque, AxPA_Fec_Actualizacion, AxPA_Parte, AxPA_Precio_Maximo)
     SELECT O.Emp_Id, O.Articulo_Id, O.Prov_Id, @Agencia_Destino_Id, O.AxPA_Costo, O.AxPA_Bonificacion_Monto,
         O.AxPA_Impuesto_Especifico, O.AxPA_Monto_Estiba, O.AxPA_Desc_Comercial, O.AxPA_Desc_Financiero, O.AxPA_Disponible,
         O.AxPA_Factor_Empaque, GETDATE(), O.AxPA_Parte, O.AxPA_Precio_Maximo
@@ -2774,7 +2772,7 @@ GO
 -- the articles at their branches (a price of 0 leaves that price as it was).
 CREATE PROCEDURE dbo.Cambio_Precios_Carga_Masiva @Emp_Id int, @Precios_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     UPDATE Articulo_x_Sucursal SET
         AxS_Precio1 = CASE WHEN ISNULL(D.Detalle_Precio1, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio1 ELSE D.Detalle_Precio1 END,
         AxS_Precio2 = CASE WHEN ISNULL(D.Detalle_Precio2, 0) = 0 THEN Articulo_x_Sucursal.AxS_Precio2 ELSE D.Detalle_Precio2 END,
@@ -2792,7 +2790,7 @@ GO
 -- yet, and their lines.
 CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente @Emp_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT A.Emp_Id, A.PedidoWeb_id, A.Suc_Id, A.Bodega_id, A.Cliente_Id, A.Usuario_Id, A.PedidoWeb_Fec_Transaccion
     FROM Inv_Pedido_Web_Encabezado A
     WHERE A.Emp_Id = @Emp_Id AND ISNULL(A.PedidoWeb_Procesado, 0) = 0
@@ -2801,7 +2799,7 @@ END
 GO
 CREATE PROCEDURE dbo.PV_Prefactura_Determina_Lista_Pendiente_Detalle @Emp_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     SELECT D.Emp_Id, D.PedidoWeb_id, D.Suc_Id, D.Detalle_id, D.Articulo_Id, D.Detalle_Cantidad
     FROM Inv_Pedido_Web_Detalle D
     INNER JOIN Inv_Pedido_Web_Encabezado A ON A.Emp_Id = D.Emp_Id AND A.Suc_Id = D.Suc_Id AND A.PedidoWeb_id = D.PedidoWeb_id
@@ -2815,10 +2813,8 @@ GO
 CREATE PROCEDURE dbo.CU_Copiar_Datos_Sucursal_Bodega @Emp_Id int, @Suc_Id int, @Bodega_Origen_Id int, @Tipo_Copia int,
     @Suc_Destino_Id int, @Bodega_Destino_Id int AS
 BEGIN
-    SET NOCOUNT ON
-    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5,
-        AxS_Precio6, AxS_Margen1, AxS_Margen2, AxS_Margen3, AxS_Margen4, AxS_Margen5, AxS_Margen6, AxS_Costo_Actual,
-        AxS_Activo_Venta, AxS_Fec_Actualizacion)
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Precio2, AxS_Precio3, AxS_Precio4, AxS_Precio5, AxS_Precio6, AxS_Margen1, AxS_Margen2, AxS_Margen3, AxS_Margen4, AxS_Margen5, AxS_Margen6, AxS_Costo_Actual, AxS_Activo_Venta, AxS_Fec_Actualizacion)
     SELECT O.Emp_Id, @Suc_Destino_Id, O.Articulo_Id, O.AxS_Precio1, O.AxS_Precio2, O.AxS_Precio3, O.AxS_Precio4, O.AxS_Precio5,
         O.AxS_Precio6, O.AxS_Margen1, O.AxS_Margen2, O.AxS_Margen3, O.AxS_Margen4, O.AxS_Margen5, O.AxS_Margen6, O.AxS_Costo_Actual,
         O.AxS_Activo_Venta, GETDATE()
@@ -2837,7 +2833,7 @@ GO
 -- price of the customer's tier at the branch (tier 1 without a customer) and the warehouse stock.
 CREATE PROCEDURE dbo.INV_Prefactura_BuscarArt @Emp_Id int, @Suc_Id int, @Bodega_Id int, @Nombre varchar(255), @Cliente_Id int AS
 BEGIN
-    SET NOCOUNT ON
+    SET NOCOUNT ON;
     DECLARE @Precio int = 1
     SELECT @Precio = ISNULL(Cliente_Precio, 1) FROM Cliente WHERE Emp_Id = @Emp_Id AND Cliente_Id = @Cliente_Id
     SELECT A.Articulo_Id, A.Articulo_Nombre,
@@ -2849,6 +2845,100 @@ BEGIN
     LEFT JOIN Articulo_x_Bodega B ON B.Emp_Id = A.Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Articulo_Id = A.Articulo_Id
     WHERE A.Emp_Id = @Emp_Id AND A.Articulo_Nombre LIKE '%' + @Nombre + '%'
     ORDER BY A.Articulo_Nombre
+END
+GO
+-- CU_Cliente_Frecuente_Reiniciar (TClienteFrecuente.Reiniciar_Plan): the cards of the plan start again
+-- with no points won or redeemed.
+CREATE PROCEDURE dbo.CU_Cliente_Frecuente_Reiniciar @Emp_Id int, @CF_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Cliente_Frecuente_Tarjeta SET CF_Tarjeta_Punto_Gl_Ganado = 0, CF_Tarjeta_Punto_Gl_Canjeado = 0,
+        CF_Tarjeta_Punto_Lc_Ganado = 0, CF_Tarjeta_Punto_Lc_Canjeado = 0, CF_Tarjeta_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id
+END
+GO
+-- Cliente_Frecuente_Asignar_Acciones (TCFSorteo.Asignar_Acciones): each card of the plan gets, for the draw,
+-- one action per Sorteo_Valor_Accion points it holds (won less redeemed); a draw that resets points
+-- redeems the points the actions used.
+CREATE PROCEDURE dbo.Cliente_Frecuente_Asignar_Acciones @Emp_Id int, @CF_Id int, @Sorteo_Id bigint AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Valor bigint = 0
+    DECLARE @Inicializa bit = 0
+    SELECT @Valor = ISNULL(Sorteo_Valor_Accion, 0), @Inicializa = ISNULL(Sorteo_Inicializa_Puntos, 0)
+    FROM Cliente_Frecuente_Sorteo WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+    IF @Valor <= 0 RETURN;
+    DELETE FROM Cliente_Frecuente_Sorteo_Detalle WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+    INSERT INTO Cliente_Frecuente_Sorteo_Detalle (Emp_Id, CF_Id, Sorteo_Id, CF_Tarjeta_Id, Detalle_Accion)
+    SELECT T.Emp_Id, T.CF_Id, @Sorteo_Id, T.CF_Tarjeta_Id,
+        FLOOR((ISNULL(T.CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(T.CF_Tarjeta_Punto_Gl_Canjeado, 0)) / @Valor)
+    FROM Cliente_Frecuente_Tarjeta T
+    WHERE T.Emp_Id = @Emp_Id AND T.CF_Id = @CF_Id
+      AND ISNULL(T.CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(T.CF_Tarjeta_Punto_Gl_Canjeado, 0) >= @Valor
+    IF @Inicializa = 1
+        UPDATE Cliente_Frecuente_Tarjeta SET CF_Tarjeta_Punto_Gl_Canjeado = ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0)
+            + FLOOR((ISNULL(CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0)) / @Valor) * @Valor,
+            CF_Tarjeta_Fec_Actualizacion = GETDATE()
+        WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id
+          AND ISNULL(CF_Tarjeta_Punto_Gl_Ganado, 0) - ISNULL(CF_Tarjeta_Punto_Gl_Canjeado, 0) >= @Valor
+    UPDATE Cliente_Frecuente_Sorteo SET Sorteo_Ult_Fecha_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND CF_Id = @CF_Id AND Sorteo_Id = @Sorteo_Id
+END
+GO
+-- Comi_Comisiones_Calcular (TComision.CalcularComisiones): the commission's payment rows of the period's
+-- month (COMI_Comision_Pago, replaced): per branch and seller of the commission, the invoiced amount; it is
+-- commissionable when the branch's total falls in the branch's range, at the seller's percentage.
+CREATE PROCEDURE dbo.Comi_Comisiones_Calcular @Emp_Id int, @Comision_Id int, @Desde datetime, @Hasta datetime, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Ano int = YEAR(@Hasta)
+    DECLARE @Mes int = MONTH(@Hasta)
+    DELETE FROM COMI_Comision_Pago WHERE Emp_Id = @Emp_Id AND Comision_Id = @Comision_Id AND ComPago_Ano = @Ano AND ComPago_Mes = @Mes
+    INSERT INTO COMI_Comision_Pago (Emp_Id, Comision_Id, Suc_Id, Vendedor_Id, ComPago_Vend_Principal, ComPago_Monto_Vendido_Tot, ComPago_Porc_Sucursal, ComPago_Monto_Vendido, ComPago_Monto_Comisionable, ComPago_Porc_Comision, ComPago_Monto_Comision, Usuario_Id, ComPago_Fecha_Crea, ComPago_Ano, ComPago_Mes)
+    SELECT V.Emp_id, V.Comision_id, V.Suc_id, V.Vendedor_Id, 1, T.Total, S.Porcentaje, ISNULL(F.Vendido, 0),
+        CASE WHEN T.Total >= ISNULL(S.Comision_Rango_Minimo, 0) AND (ISNULL(S.Comision_Rango_Maximo, 0) = 0 OR T.Total <= S.Comision_Rango_Maximo)
+            THEN ISNULL(F.Vendido, 0) ELSE 0 END,
+        ISNULL(V.Porcentaje_Contado, 0),
+        CASE WHEN T.Total >= ISNULL(S.Comision_Rango_Minimo, 0) AND (ISNULL(S.Comision_Rango_Maximo, 0) = 0 OR T.Total <= S.Comision_Rango_Maximo)
+            THEN ROUND(ISNULL(F.Vendido, 0) * ISNULL(V.Porcentaje_Contado, 0) / 100, 2) ELSE 0 END,
+        @Usuario_Id, GETDATE(), @Ano, @Mes
+    FROM COMI_Comision_X_Vendedor V
+    INNER JOIN COMI_Comision_X_Sucursal S ON S.Emp_id = V.Emp_id AND S.Comision_id = V.Comision_id AND S.Suc_id = V.Suc_id
+    INNER JOIN (SELECT Suc_Id, SUM(ISNULL(Factura_Total, 0)) AS Total FROM Factura_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Factura_Fecha >= @Desde AND Factura_Fecha < DATEADD(day, 1, @Hasta) GROUP BY Suc_Id) T ON T.Suc_Id = V.Suc_id
+    LEFT JOIN (SELECT Suc_Id, Vendedor_Id, SUM(ISNULL(Factura_Total, 0)) AS Vendido FROM Factura_Encabezado
+        WHERE Emp_Id = @Emp_Id AND Factura_Fecha >= @Desde AND Factura_Fecha < DATEADD(day, 1, @Hasta) GROUP BY Suc_Id, Vendedor_Id) F
+        ON F.Suc_Id = V.Suc_id AND F.Vendedor_Id = V.Vendedor_Id
+    WHERE V.Emp_id = @Emp_Id AND V.Comision_id = @Comision_Id
+END
+GO
+-- Genera_Archivo_Texto (TTipo_Articulo.GeneraArchivoTexto): the lines of the text file of an article type
+-- for a branch: its articles whose branch data changed since the date, with their price.
+CREATE PROCEDURE dbo.Genera_Archivo_Texto @Emp_Id int, @Suc_Id int, @Fecha datetime, @Tipo_Articulo_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT A.Articulo_Id, A.Articulo_Nombre, S.AxS_Precio1 AS Precio,
+        A.Articulo_Id + ';' + A.Articulo_Nombre + ';' + CAST(S.AxS_Precio1 AS varchar(30)) AS Linea
+    FROM Articulo A
+    INNER JOIN Articulo_x_Sucursal S ON S.Emp_Id = A.Emp_Id AND S.Suc_Id = @Suc_Id AND S.Articulo_Id = A.Articulo_Id
+    WHERE A.Emp_Id = @Emp_Id AND A.Tipo_Articulo_Id = @Tipo_Articulo_Id AND ISNULL(S.AxS_Fec_Actualizacion, A.Articulo_Fec_Actualizacion) >= @Fecha
+    ORDER BY A.Articulo_Id
+END
+GO
+-- Inv_Articulo_Sin_Movimiento (TDescuento.Generar_Datos): at the listed branches, the articles with stock
+-- that have not sold for the given days, with the price the given discount percentage leaves.
+CREATE PROCEDURE dbo.Inv_Articulo_Sin_Movimiento @Emp_Id int, @Dias int, @Porc_Venta float, @Sucursales varchar(max) AS
+BEGIN
+    SET NOCOUNT ON;
+    SELECT B.Suc_Id, A.Articulo_Id, A.Articulo_Nombre, SUM(ISNULL(B.AxB_Existencia, 0)) AS Existencia, MAX(B.AxB_Fec_Ult_Venta) AS Ultima_Venta,
+        MAX(S.AxS_Precio1) AS Precio, ROUND(MAX(S.AxS_Precio1) * (100 - @Porc_Venta) / 100, 2) AS Precio_Descuento, @Porc_Venta AS Porcentaje
+    FROM Articulo_x_Bodega B
+    INNER JOIN Articulo A ON A.Emp_Id = B.Emp_Id AND A.Articulo_Id = B.Articulo_Id
+    LEFT JOIN Articulo_x_Sucursal S ON S.Emp_Id = B.Emp_Id AND S.Suc_Id = B.Suc_Id AND S.Articulo_Id = B.Articulo_Id
+    WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id IN (SELECT CAST(value AS int) FROM STRING_SPLIT(@Sucursales, ',') WHERE LTRIM(value) <> '')
+    GROUP BY B.Suc_Id, A.Articulo_Id, A.Articulo_Nombre
+    HAVING SUM(ISNULL(B.AxB_Existencia, 0)) > 0 AND (MAX(B.AxB_Fec_Ult_Venta) IS NULL OR MAX(B.AxB_Fec_Ult_Venta) < DATEADD(day, -@Dias, GETDATE()))
+    ORDER BY B.Suc_Id, A.Articulo_Id
 END
 GO
 -- Sucursal_Meta: the monthly goals of a branch (TSucursalMeta), read by the dashboard
@@ -2881,71 +2971,12 @@ CREATE TABLE Tipo_Mov_Inventario (
     PRIMARY KEY (Emp_Id, Tipo_Id)
 )
 GO
--- The article's classification, taxes and sale discounts, as the article lookup (TArticuloImagen
--- Consultar_Articulo: the article's general data, its branch taxes and the discounts in force for
--- the branch by article, category, department and supplier) and their catalogs read them.
-CREATE TABLE Categoria_Articulo (
-    Emp_Id int NOT NULL,
-    Categoria_Id int NOT NULL,
-    Categoria_Nombre varchar(255) NULL,
-    Categoria_Etiqueta_Titulo varchar(255) NULL,
-    Categoria_Meta_Descripcion varchar(500) NULL,
-    Categoria_Imagen_Menu varchar(500) NULL,
-    Categoria_Imagen_Header varchar(500) NULL,
-    Categoria_Fec_Actualizacion datetime NULL,
-    PRIMARY KEY (Emp_Id, Categoria_Id)
-)
-GO
-CREATE TABLE SubCategoria_Articulo (
-    Emp_Id int NOT NULL,
-    Categoria_Id int NOT NULL,
-    SubCategoria_Id int NOT NULL,
-    SubCategoria_Nombre varchar(255) NULL,
-    SubCategoria_Etiqueta_Titulo varchar(255) NULL,
-    SubCategoria_Meta_Descripcion varchar(500) NULL,
-    SubCategoria_Imagen_Menu varchar(500) NULL,
-    SubCategoria_Imagen_Header varchar(500) NULL,
-    SubCategoria_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Categoria_Id, SubCategoria_Id)
-)
-GO
-CREATE TABLE Casa (
-    Emp_Id int NOT NULL,
-    Casa_Id int NOT NULL,
-    Casa_Nombre varchar(255) NULL,
-    PRIMARY KEY (Emp_Id, Casa_Id)
-)
-GO
 CREATE TABLE Tipo_Articulo (
     Emp_Id int NOT NULL,
     Tipo_Articulo_Id int NOT NULL,
     Tipo_Articulo_Nombre varchar(255) NULL,
     Tipo_Articulo_Fec_Actualizacion datetime NULL,
     PRIMARY KEY (Emp_Id, Tipo_Articulo_Id)
-)
-GO
-CREATE TABLE Impuesto_Articulo (
-    Emp_Id int NOT NULL,
-    Articulo_Id varchar(50) NOT NULL,
-    Impuesto_Id int NOT NULL,
-    Impuesto_Monto float NULL,
-    Impuesto_Porcentaje float NULL,
-    Impuesto_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Articulo_Id, Impuesto_Id)
-)
-GO
-CREATE TABLE Impuesto_Sucursal (
-    Emp_Id int NOT NULL,
-    Impuesto_Id int NOT NULL,
-    Suc_Id int NOT NULL,
-    Impuesto_Porcentaje float NULL,
-    Impuesto_Aplica_Venta bit NULL,
-    Impuesto_Aplica_Compra bit NULL,
-    Impuesto_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
-    PRIMARY KEY (Emp_Id, Impuesto_Id, Suc_Id)
 )
 GO
 CREATE TABLE Descuento_Venta (
@@ -2979,6 +3010,8 @@ CREATE TABLE Descuento_Venta (
     Descuento_Global bit NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Descuento_Dia float NULL,
+    Articulo_Activo_Venta bit NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id)
 )
 GO
@@ -2988,6 +3021,9 @@ CREATE TABLE Descuento_Venta_Sucursal (
     Suc_Id int NOT NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL,
+    Articulo_Id varchar(50) NULL,
+    Descuento_Porcentaje float NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
 )
 GO
@@ -2998,6 +3034,14 @@ CREATE TABLE Descuento_Venta_Articulo (
     Descuento_Porcentaje float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
+    Categoria_Id int NULL,
+    Porcentaje_Contado float NULL,
+    SubCategoria_Id int NULL,
+    SubCategoria2_Id int NULL,
+    SubCategoria3_Id int NULL,
+    SubCategoria4_Id int NULL,
+    Porcentaje_Credito float NULL,
+    Depto_Id int NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Articulo_Id)
 )
 GO
@@ -3012,7 +3056,8 @@ CREATE TABLE Descuento_Venta_Categoria (
     Porcentaje_Contado float NULL,
     Porcentaje_Credito float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int NULL,
+    Prov_Id int NULL
 )
 GO
 CREATE TABLE Descuento_Venta_Departamento (
@@ -3030,6 +3075,7 @@ CREATE TABLE Descuento_Venta_Proveedor (
     Prov_Id int NOT NULL,
     Categoria_Id int NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int NULL,
+    Articulo_Activo_Venta bit NULL
 )
 GO

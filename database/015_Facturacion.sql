@@ -46,19 +46,19 @@ CREATE TABLE PV_Preventa_Encabezado (
     Ubicacion_Id int NULL,
     Preventa_Clase varchar(255) NULL,
     Preventa_Porc_Desc_Global bit NULL,
-    MonederoTarj_id varchar(255) NULL,
+    MonederoTarj_id varchar(50) NULL,
     Monedero_WS_Consecutivo int NULL,
     Operacion_Id int NULL,
     Cierre_id int NULL,
     Caja_Id int NULL,
-    Factura_Id int NULL,
+    Factura_Id bigint NULL,
     Factura_Fecha datetime NULL,
     Preventa_Analizada bit NULL,
     Preventa_Nota_Encabezado varchar(255) NULL,
     Preventa_Nota_Pie varchar(255) NULL,
-    Identificacion_Id int NULL,
+    Identificacion_Id varchar(50) NULL,
     Identificacion_Nombre varchar(255) NULL,
-    Identificacion_Direccion varchar(255) NULL,
+    Identificacion_Direccion varchar(500) NULL,
     Identificacion_Correo varchar(255) NULL,
     Preventa_Descuento_FP float NULL,
     Preventa_Descuento_Tarjeta_FP float NULL,
@@ -74,7 +74,7 @@ CREATE TABLE PV_Preventa_Encabezado (
     Nivel1_Id int NULL,
     Nivel2_Id int NULL,
     Identificacion_Correo_CC varchar(255) NULL,
-    Actividad_Economica varchar(255) NULL,
+    Actividad_Economica varchar(50) NULL,
     Identificacion_Id_Formato varchar(255) NULL,
     Emp_Id int NOT NULL,
     TipoDoc_Id int NOT NULL,
@@ -162,8 +162,8 @@ GO
 -- Layaways (020 TApartado, TApartadoEncabezado): the layaway header as the invoice header is
 -- written, and the layaway balance.
 CREATE TABLE Apartado_Encabezado (
-    Factura_Descuento_FP float NULL,
-    Factura_Descuento_Tarjeta_FP float NULL,
+    Factura_Descuento_FP int NULL,
+    Factura_Descuento_Tarjeta_FP int NULL,
     Resolucion_Fec_Vencimiento datetime NULL,
     Marca_Comercial_Id int NULL,
     Consecutivo bigint NULL,
@@ -234,8 +234,8 @@ CREATE TABLE Apartado_Encabezado (
     Identificacion_Nombre varchar(255) NULL,
     Identificacion_Direccion varchar(max) NULL,
     Factura_Estado int NULL,
-    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id),
-    Apartado_Id bigint NULL
+    Apartado_Id bigint NULL,
+    PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
 )
 GO
 CREATE TABLE Apartado (
@@ -264,7 +264,7 @@ GO
 CREATE TABLE PV_Preventa_Detalle (
     Detalle_Costo_Unitario float NULL,
     Detalle_Porc_Precio_Sug float NULL,
-    Detalle_Factor_Unidades float NULL,
+    Detalle_Factor_Unidades int NULL,
     Detalle_Costo_Unitario_Dolar float NULL,
     Detalle_Tipo_Cambio float NULL,
     Detalle_Desc_Financiero_Porc float NULL,

@@ -210,8 +210,6 @@ GO
 CREATE TABLE cxc_Clientes (
     Empresa int NULL,
     ID int NULL,
-    -- The customer number (the CXC_SigContador_LDCOM counter); the code compares it with numeric ids
-    -- (TCXCNotas.Obtener_Cliente_CXC, TCXCCliente.vb:224).
     Numero bigint NULL,
     Saldo_Acreedor float NULL,
     Fecha_UltPago datetime NULL,
@@ -263,6 +261,8 @@ CREATE TABLE cxc_Clientes (
 )
 GO
 CREATE TABLE CxC_Facturas (
+    Mora_Calculada float NOT NULL DEFAULT 0,
+    Mora_Pagada float NOT NULL DEFAULT 0,
     Saldo float NULL,
     Empresa bigint NULL,
     Cliente bigint NULL,
@@ -460,6 +460,7 @@ BEGIN
     SELECT Value - 1 AS Valor FROM cxc_Contadores WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
 END
 
+GO
 -- Tables the code of this part (and its 015 facade methods) reads or writes.
 -- TCXCRecibo.5.vb:114
 CREATE TABLE Autorizador_Servicio (
@@ -468,7 +469,32 @@ CREATE TABLE Autorizador_Servicio (
     Autorizador_Id int NULL,
     Autorizador_Terminal varchar(255) NULL,
     Autorizador_Requiere_WebService bit NULL,
-    Autorizador_Agencia varchar(255) NULL
+    Autorizador_Agencia varchar(255) NULL,
+    Autorizador_Activa_Confirmacion_Recargas bit NULL,
+    Autorizador_Actualiza_Llaves int NULL,
+    Autorizador_Banco int NULL,
+    Autorizador_Canal varchar(255) NULL,
+    Autorizador_Clave varchar(255) NULL,
+    Autorizador_CodigoInterno varchar(255) NULL,
+    Autorizador_Codigo_Interfaz varchar(255) NULL,
+    Autorizador_Conciliacion_Archivo bit NULL,
+    Autorizador_Estado varchar(255) NULL,
+    Autorizador_FTP_Clave varchar(255) NULL,
+    Autorizador_FTP_Directorio varchar(255) NULL,
+    Autorizador_FTP_URL varchar(255) NULL,
+    Autorizador_FTP_Usuario varchar(255) NULL,
+    Autorizador_Fec_Actualizacion datetime NULL,
+    Autorizador_Intentos_TimeOut int NULL,
+    Autorizador_Llave varchar(255) NULL,
+    Autorizador_Nombre varchar(255) NULL,
+    Autorizador_Nombre_Archivo varchar(255) NULL,
+    Autorizador_Permite_Consulta_saldo bit NULL,
+    Autorizador_Requiere_Confirmacion int NULL,
+    Autorizador_TimeOut int NULL,
+    Autorizador_URL varchar(255) NULL,
+    Autorizador_URL_Paquetes varchar(255) NULL,
+    Autorizador_Usuario varchar(255) NULL,
+    Usuario_Id int NULL
 )
 GO
 
@@ -477,7 +503,19 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
-    AxC_Terminal varchar(255) NULL
+    AxC_Terminal varchar(255) NULL,
+    AXC_Intentos_TimeOut int NULL,
+    AXC_TimeOut int NULL,
+    AxC_Activa_Confirmacion_Recargas bit NULL,
+    AxC_Activo bit NULL,
+    AxC_Agencia int NULL,
+    AxC_Banco int NULL,
+    AxC_Canal varchar(255) NULL,
+    AxC_Clave varchar(255) NULL,
+    AxC_Fec_Actualizacion datetime NULL,
+    AxC_URL varchar(255) NULL,
+    AxC_URL_Paquetes varchar(255) NULL,
+    AxC_Usuario varchar(255) NULL
 )
 GO
 
@@ -485,7 +523,14 @@ GO
 CREATE TABLE Autorizador_X_Tarjeta (
     Emp_Id smallint NULL,
     Tarjeta_Id int NULL,
-    Autorizador_id int NULL
+    Autorizador_id int NULL,
+    AxT_Comision decimal(18,4) NULL,
+    AxT_Fec_Actualizacion datetime NULL,
+    AxT_IVAComision varchar(255) NULL,
+    AxT_Orden int NULL,
+    AxT_RetencionIV varchar(255) NULL,
+    AxT_Retension decimal(18,4) NULL,
+    Consecutivo int NULL
 )
 GO
 
@@ -494,7 +539,39 @@ CREATE TABLE Inv_Guia_Cliente_Encabezado (
     Guia_Estado varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Guia_Id int NULL
+    Guia_Id int NULL,
+    Cliente_Id bigint NULL,
+    Cliente_Nombre varchar(200) NULL,
+    Cliente_Direccion varchar(200) NULL,
+    Cliente_Telefono varchar(200) NULL,
+    Cliente_Ruta int NULL,
+    Guia_Total_Cobro float NULL,
+    Guia_Total_NoCobro float NULL,
+    Guia_Fecha_Crea datetime NULL,
+    Guia_Usuario_Crea int NULL,
+    Guia_Fecha_Modifica datetime NULL,
+    Guia_Usuario_Modifica int NULL,
+    Guia_Fecha_Aplica datetime NULL,
+    Guia_Usuario_Aplica int NULL,
+    Guia_Fecha_Imprime datetime NULL,
+    Guia_Usuario_Imprime int NULL,
+    Guia_Fecha_Liquida datetime NULL,
+    Guia_Usuario_Liquida int NULL,
+    Guia_Total_Peso_Cobro float NULL,
+    Guia_Total_Peso_NoCobro float NULL,
+    Guia_Total_Volumen_Cobro float NULL,
+    Guia_Total_Volumen_NoCobro float NULL,
+    Detalle_Guia_Cliente bigint NULL,
+    Detalle_Id int NULL,
+    Detalle_Bulto_General float NULL,
+    Detalle_Bulto_Fragil float NULL,
+    Camion_Id int NULL,
+    Chofer_Id int NULL,
+    Guia_Fecha_Salida datetime NULL,
+    Guia_Fecha_Ingreso datetime NULL,
+    Guia_Observacion varchar(200) NULL,
+    Guia_Fecha_DesAplica datetime NULL,
+    Guia_Usuario_DesAplica int NULL
 )
 GO
 
@@ -525,12 +602,35 @@ CREATE TABLE Servicio_Externo (
     Servicio_Id int NULL,
     Servicio_Moneda varchar(255) NULL,
     Servicio_Movimiento varchar(255) NULL,
-    Servicio_Articulo_Id int NULL,
+    Servicio_Articulo_Id varchar(50) NULL,
     Servicio_Nombre varchar(255) NULL,
     Servicio_Codigo_Externo varchar(255) NULL,
     Servicio_Empresa_Servicio_Id int NULL,
     Servicio_Impresion_Especial bit NULL,
-    Servicio_Tipo varchar(255) NULL
+    Servicio_Tipo varchar(255) NULL,
+    Imagen_Path varchar(255) NULL,
+    Servicio_Activo bit NULL,
+    Servicio_Activo_Quiosco bit NULL,
+    Servicio_Antiguedad_Cobro bit NULL,
+    Servicio_Etiqueta_Busqueda varchar(255) NULL,
+    Servicio_Fec_Actualizacion datetime NULL,
+    Servicio_Formato_Busqueda varchar(255) NULL,
+    Servicio_Monto float NULL,
+    Servicio_Monto_Maximo float NULL,
+    Servicio_Monto_Minimo float NULL,
+    Servicio_Nombre_Proveedor varchar(255) NULL,
+    Servicio_Paga_Montos_Mayores bit NULL,
+    Servicio_Paga_Montos_Menores bit NULL,
+    Servicio_Pago_App varchar(255) NULL,
+    Servicio_Pago_Cheque bit NULL,
+    Servicio_Pago_Efectivo bit NULL,
+    Servicio_Pago_Extranjera bit NULL,
+    Servicio_Pago_Tarjeta bit NULL,
+    Servicio_Permite_Cobro_Tardio bit NULL,
+    Servicio_Permite_Reversion bit NULL,
+    Servicio_Proveedor_Servicio_Activo bit NULL,
+    Servicio_Tipo_Monto_Permitido int NULL,
+    Servicio_Venta_Paquetes bit NULL
 )
 GO
 
@@ -540,7 +640,8 @@ CREATE TABLE Servicio_Externo_Llave_Consulta (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Servicio_Id int NULL,
-    Servicio_Llave_Id int NULL
+    Servicio_Llave_Id int NULL,
+    Servicio_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -548,7 +649,9 @@ GO
 CREATE TABLE Servicio_Externo_Tipo (
     Tipo_Nombre varchar(255) NULL,
     Emp_Id smallint NULL,
-    Tipo_Id int NULL
+    Tipo_Id int NULL,
+    Tipo_Activo_Quiosco bit NULL,
+    Tipo_Fec_Actualizacion datetime NULL
 )
 GO
 
@@ -558,4 +661,32 @@ CREATE TABLE tipo_cambios (
     Fecha datetime NULL,
     Moneda bigint NULL
 )
+GO
+
+-- After a receipt (TCXCRecibo.Cliente_FacturasVencidas): the customer is marked as having overdue documents
+-- (cxc_Clientes.Vencidas) while an invoice of theirs with a balance is past its due date.
+CREATE PROCEDURE dbo.CXC_CierreCtesVencidosXCliente @Empresa int, @Cliente bigint
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE cxc_Clientes
+       SET Vencidas = CASE WHEN EXISTS (SELECT 1 FROM CxC_Facturas F WHERE F.Empresa = @Empresa AND F.Cliente = @Cliente
+                                           AND ISNULL(F.Saldo, 0) > 0 AND F.Vencimiento < GETDATE()) THEN 1 ELSE 0 END,
+           Fecha_Actualizacion = GETDATE()
+     WHERE Empresa = @Empresa AND Numero = @Cliente
+END
+GO
+-- Late-fee payment of a receipt line (TCXCRecibo.Ejecutar_MoraPago): the document's paid late fee grows by the fee
+-- part of the payment, and the receipt (@TipoDocPadre, @NumDocPadre) is tied to the document by that amount.
+CREATE PROCEDURE dbo.CXC_Mora_Pago @Empresa int, @TipoDoc int, @Numero varchar(255), @TipoDocPadre int, @NumDocPadre varchar(255),
+    @Tipo varchar(10), @Mora float, @Abono_Capital float, @Abono_Mora float
+AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE CxC_Facturas SET Mora_Pagada = Mora_Pagada + @Abono_Mora, Fecha_Actualizacion = GETDATE()
+     WHERE Empresa = @Empresa AND Tipo = @TipoDoc AND Numero = @Numero
+    INSERT INTO cxc_DetalleDocumentos (TipoDocPadre, NumDocPadre, TipoDocDetalle, NumDocDetalle, Abono, Fecha, Saldo_DocDetalle, id_empresa,
+           Fecha_Actualizacion)
+    VALUES (@TipoDocPadre, @NumDocPadre, @TipoDoc, @Numero, @Abono_Mora, GETDATE(), 0, @Empresa, GETDATE())
+END
 GO
