@@ -147,7 +147,7 @@ CREATE TABLE Articulo (
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
     Articulo_Fec_Inclusion datetime NULL,
-    Articulo_Proveedor_Principal varchar(200) NULL,
+    Articulo_Proveedor_Principal int NULL,
     Equivalente_Id varchar(255) NULL,
     Grupo_Obs_ID int NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)

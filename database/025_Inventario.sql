@@ -1201,7 +1201,9 @@ CREATE TABLE Estadistica_Vta_Dia_Articulo (
     Estadistica_Cant_Devueltos float NULL,
     Estadistica_Costo_Dolar float NULL,
     Estadistica_Fec_Ult_Actualizacion datetime NULL,
-    Estadistica_Cantidad_Lineas_Vta float NULL
+    Estadistica_Cantidad_Lineas_Vta float NULL,
+    Estadistica_Precio_Vta float NULL,
+    Estadistica_Descuento_Vta float NULL
 )
 GO
 -- Estadistica_Vta_Mes_Articulo: first read at TOrdenLocal.10.vb.
@@ -1850,7 +1852,7 @@ CREATE TABLE Inv_Reclamo (
     No_Reclamo varchar(200) NULL,
     Detalle_Id int NULL,
     Fecha datetime NULL,
-    Usuario_Crea varchar(200) NULL,
+    Usuario_Crea int NULL,
     Estado varchar(200) NULL,
     Suc_Id_Origen int NULL,
     Suc_Id_Destino int NULL,

@@ -68,7 +68,7 @@ CREATE TABLE Cliente_Frecuente_Sorteo (
 GO
 -- Cliente_Frecuente_Sorteo_Detalle (TRepFact_CF_Acciones_Otorgadas.Designer.vb:27).
 CREATE TABLE Cliente_Frecuente_Sorteo_Detalle (
-    Detalle_Accion varchar(200) NULL,
+    Detalle_Accion int NULL,
     Emp_Id int NULL,
     CF_Id int NULL,
     Sorteo_Id bigint NULL,
