@@ -220,9 +220,8 @@ namespace WELVAVEX.Planillas
                 Sentencia.Selected(new TField("A", "UsuarioModifica"));
                 Sentencia.Selected(new TField("A", "FechaActualizacion"));
                 Sentencia.Selected(new TField("A", "Activo"));
-                // Reads a different table name from the one used elsewhere, with no company
-                // filter. Record_Col requires columns that this query does not select.
-                Sentencia.From(new TFrom("PL_Horario_Marca_Encabezado", "A", true));
+                // No company filter. Record_Col requires columns that this query does not select.
+                Sentencia.From(new TFrom("PLMarca_Horario_Encabezado", "A", true));
                 
                 if (Sentencia.Open())
                 {

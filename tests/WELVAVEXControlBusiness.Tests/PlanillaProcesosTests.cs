@@ -52,26 +52,62 @@ namespace WELVAVEX.ControlBusiness.Tests
             return vEmpleado;
         }
 
+        static TRegPlanilla Periodo(int pEmpresa, int pTipo)
+        {
+            return new TRegPlanilla { Empresa = pEmpresa, TipoPlanilla = pTipo, Periodicidad = 3, NumNomina = 7, DiasPeriodo = 15, HrsPeriodo = 120,
+                FechaDesde = new DateTime(2024, 3, 1), FechaHasta = new DateTime(2024, 3, 15), Usuario_ID = "test" };
+        }
+
+        /// <summary>
+        /// A company whose salary concept is 1 and social security 2 (10.5 %) on account 5101 and net pay on
+        /// account 2101, and the run of 1 to 15 March 2024 of its new employee of 600000 a month generated, cut
+        /// and closed as the façade does; the employee's number.
+        /// </summary>
+        int PlanillaCerrada(int pEmpresa, out int pTipo)
+        {
+            Escalar("Delete From PL_ParametrosPlanilla Where Empresa = @p0", pEmpresa);
+            Escalar("Insert Into PL_ParametrosPlanilla (Empresa, Ordinario, CCSS, CtaContable) Values (@p0, 1, 2, 2101)", pEmpresa);
+            Escalar("Delete From PL_Ingresos_Deducciones Where Empresa = @p0", pEmpresa);
+            Escalar("Insert Into PL_Ingresos_Deducciones (Empresa, Id, Tipo, Descripcion, IndMontoPorc, Valor, Prioridad, CtaContable) Values (@p0, 1, 'I', 'Salario', 0, 0, 1, 5101), (@p0, 2, 'D', 'CCSS', 1, 10.5, 2, 2102)", pEmpresa);
+            pTipo = TipoPlanilla(pEmpresa);
+            int vEmpleado = Empleado(pEmpresa, pTipo, 600000);
+            Assert.Equal("", new TPlanilla().GenerarPlanilla(_Llave, Periodo(pEmpresa, pTipo)));
+            Assert.Equal("", new TPlanilla().GenerarCortePlanilla(_Llave, Periodo(pEmpresa, pTipo)));
+            Assert.Equal("", new TPlanilla().GenerarCierrePlanilla(_Llave, Periodo(pEmpresa, pTipo)));
+            return vEmpleado;
+        }
+
         [Fact]
         public void Planilla_GeneraCortaYCierra_ConElSalarioYLaCargaSocialDelEmpleado()
         {
-            Escalar("Delete From PL_ParametrosPlanilla Where Empresa = @p0", Empresa);
-            Escalar("Insert Into PL_ParametrosPlanilla (Empresa, Ordinario, CCSS) Values (@p0, 1, 2)", Empresa);
-            Escalar("Delete From PL_Ingresos_Deducciones Where Empresa = @p0", Empresa);
-            Escalar("Insert Into PL_Ingresos_Deducciones (Empresa, Id, Tipo, Descripcion, IndMontoPorc, Valor, Prioridad) Values (@p0, 1, 'I', 'Salario', 0, 0, 1), (@p0, 2, 'D', 'CCSS', 1, 10.5, 2)", Empresa);
-            int vTipo = TipoPlanilla(Empresa);
-            int vEmpleado = Empleado(Empresa, vTipo, 600000);
-            TRegPlanilla vPlanilla = new TRegPlanilla { Empresa = Empresa, TipoPlanilla = vTipo, Periodicidad = 3, NumNomina = 7, DiasPeriodo = 15, HrsPeriodo = 120,
-                FechaDesde = new DateTime(2024, 3, 1), FechaHasta = new DateTime(2024, 3, 15), Usuario_ID = "test" };
-
-            Assert.Equal("", new TPlanilla().GenerarPlanilla(_Llave, vPlanilla));
-            Assert.Equal("", new TPlanilla().GenerarCortePlanilla(_Llave, vPlanilla));
-            Assert.Equal("", new TPlanilla().GenerarCierrePlanilla(_Llave, vPlanilla));
+            int vEmpleado = PlanillaCerrada(Empresa, out int vTipo);
 
             List<TRegDetalleSalario> vLineas = new TPlanilla().Consulta_DetalleSalario(Empresa, vEmpleado, vTipo, "7");
             Assert.Equal(new[] { "Salario (15.00) 300000 0", "CCSS 0 31500" }, vLineas.Select(l => l.Nombre + " " + l.Ingreso.ToString("0") + " " + l.Deduccion.ToString("0")));
             Assert.Equal(300000m, Convert.ToDecimal(Escalar("Select Ingresos From Pl_LibroSalarios Where Empresa = @p0 And Empleado = @p1 And Ano = 2024 And Mes = 3", Empresa, vEmpleado)));
             Assert.Equal(new DateTime(2024, 3, 16), new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = Empresa, TipoPlanilla = vTipo }).FechaDesde);
+        }
+
+        [Fact]
+        public void Asiento_DebitaIngresosYAcreditaDeduccionesYNetoDeLaPlanillaCerrada()
+        {
+            PlanillaCerrada(Empresa + 4, out int vTipo);
+
+            Assert.Equal("", new TPlanilla().GenerarAsiento(_Llave, Periodo(Empresa + 4, vTipo)));
+
+            Assert.Equal(new[] { "2101 1 268500", "2102 1 31500", "5101 0 300000" }, new[] { 2101, 2102, 5101 }.Select(c => c + " " +
+                Convert.ToInt32(Escalar("Select Credito From Pl_AsientoDeta Where Empresa = @p0 And TipoPlanilla = @p1 And NumNomina = 7 And CtaContable = @p2", Empresa + 4, vTipo, c)) + " " +
+                Convert.ToDecimal(Escalar("Select Monto From Pl_AsientoDeta Where Empresa = @p0 And TipoPlanilla = @p1 And NumNomina = 7 And CtaContable = @p2", Empresa + 4, vTipo, c)).ToString("0")));
+        }
+
+        [Fact]
+        public void Sicere_ReportaElSalarioDelMesDeLasPlanillasCerradas()
+        {
+            int vEmpleado = PlanillaCerrada(Empresa + 5, out int vTipo);
+
+            Assert.Equal("", new TPlanilla().GenerarSicere(_Llave, new TRegPlanilla { Empresa = Empresa + 5, FechaDesde = new DateTime(2024, 3, 1), FechaHasta = new DateTime(2024, 3, 31), Usuario_ID = "test" }));
+
+            Assert.Equal(300000m, new TPlanilla().Sicere_Consulta(_Llave, Empresa + 5, vEmpleado, 2024, 3, 1).Salario);
         }
 
         [Fact]
