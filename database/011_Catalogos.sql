@@ -148,6 +148,7 @@ CREATE TABLE Articulo (
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
     Articulo_Distribucion_CEDI bit NULL,
     Articulo_Fec_Inclusion datetime NULL,
+    Articulo_Proveedor_Principal int NULL,
     Equivalente_Id varchar(255) NULL,
     Grupo_Obs_ID int NULL,
     PRIMARY KEY (Emp_Id, Articulo_Id)

@@ -401,6 +401,8 @@ CREATE TABLE Bodega (
     Bodega_Existencia_Disponible bit NULL,
     Bodega_Conversion_Automatica_Hijos_Padres bit NULL,
     Bodega_Fec_Actualizacion datetime NULL,
+    Prov_Id int NULL,
+    Prov_Nombre varchar(200) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id)
 )
 GO

@@ -68,7 +68,7 @@ CREATE TABLE Cliente_Frecuente_Sorteo (
 GO
 -- Cliente_Frecuente_Sorteo_Detalle (TRepFact_CF_Acciones_Otorgadas.Designer.vb:27).
 CREATE TABLE Cliente_Frecuente_Sorteo_Detalle (
-    Detalle_Accion varchar(200) NULL,
+    Detalle_Accion int NULL,
     Emp_Id int NULL,
     CF_Id int NULL,
     Sorteo_Id bigint NULL,
@@ -104,7 +104,8 @@ CREATE TABLE Estadistica_Vta_Dia_Categoria (
     Fecha_ID datetime NULL,
     Emp_Id int NULL,
     Suc_id int NULL,
-    Categoria_Id int NULL
+    Categoria_Id int NULL,
+    Suc_Nombre varchar(200) NULL
 )
 GO
 -- Estadistica_Vta_Dia_Depto (TRepFact_VentasXDepartamentoGraf.vb:28).
