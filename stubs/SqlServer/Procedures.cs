@@ -4,7 +4,8 @@
 // RAISERROR/THROW, and any other statement as a batch statement (results go to the client; INSERT ... EXEC inserts them).
 // Variables are held as literals and put in place of @name, as sp_executesql's parameters are. CREATE FUNCTION makes a
 // PostgreSQL function: an inline table function (RETURNS TABLE AS RETURN SELECT) a LANGUAGE sql one, a scalar function
-// (RETURNS type AS BEGIN ... END) a plpgsql one. Not SQL Server: no cursors, temporary tables, table variables or dynamic SQL.
+// (RETURNS type AS BEGIN ... END) a plpgsql one. EXEC (@sql) and sp_executesql run their text. Not SQL Server: no cursors,
+// temporary tables or table variables.
 using System.Text;
 using Npgsql;
 
@@ -202,7 +203,13 @@ static class BodyParser
             if (op != "=") value = [new Tok(K.Word, name), new Tok(K.Sym, " " + op + " "), new Tok(K.Sym, "("), .. value, new Tok(K.Sym, ")")];
             return new SetNode(name, value);
         }
-        if (tok.Is("return")) { i++; return new ReturnNode(Until(t, ref i, false)); }
+        if (tok.Is("return"))
+        {
+            i++;
+            // RETURN before another statement returns no value
+            var next = Peek(t, i);
+            return new ReturnNode(next.Kind == K.Word && Starts.Contains(next.Text) ? new List<Tok>() : Until(t, ref i, false));
+        }
         if (tok.IsAny("break", "continue")) { i++; return new JumpNode(tok.Is("break")); }
         if (tok.IsAny("raiserror", "throw")) { i++; return new RaiseNode(Until(t, ref i, false)); }
         return new SimpleNode(Until(t, ref i, false));
@@ -523,6 +530,41 @@ sealed partial class Session
                 context.Parameters[names[k]] = Value(Translator.Literal(v), types.GetValueOrDefault(names[k]));
             }
         return true;
+    }
+
+    // EXEC (@sql) / EXEC ('...'): the text the expression gives runs as a batch.
+    void Dynamic(List<Tok> t, TdsWriter w, byte doneToken)
+    {
+        string sql;
+        using (var command = new NpgsqlCommand("SELECT CAST(" + Translator.Translate(t, context) + " AS text)", pg)) sql = command.ExecuteScalar() as string;
+        if (!string.IsNullOrWhiteSpace(sql)) Batch(sql, w, 0xFF);
+        if (doneToken == 0xFD) Tds.WriteDone(w, doneToken, 0x01, 0);
+    }
+
+    // EXEC sp_executesql @sql [, N'@p int, ...', @p = value, ...]: the text runs with its own parameters.
+    void ExecuteSql(List<Tok> arguments, TdsWriter w, byte doneToken)
+    {
+        var parts = SplitTop(arguments).Select(a => arguments.GetRange(a.From, a.To - a.From)).ToList();
+        string Text(List<Tok> x)
+        {
+            using var command = new NpgsqlCommand("SELECT CAST(" + Translator.Translate(x, context) + " AS text)", pg);
+            return command.ExecuteScalar() as string;
+        }
+        string sql = Text(parts[0]);
+        var declared = parts.Count > 1 ? Translator.Tokenize(Text(parts[1]) ?? "").Where(x => x.Kind != K.Space).ToList() : new();
+        var values = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        for (int i = 2; i < parts.Count; i++)
+        {
+            var arg = parts[i].Where(x => x.Kind != K.Space).ToList();
+            string name = arg.Count > 2 && arg[1].IsSym("=") ? arg[0].Text : declared.Where(x => x.Text.StartsWith('@')).ElementAtOrDefault(i - 2).Text;
+            var value = arg.Count > 2 && arg[1].IsSym("=") ? arg.Skip(2).ToList() : arg;
+            if (name != null) values[name] = Value(Translator.Translate(Spaced(value), context), null);
+        }
+        var saved = new Dictionary<string, string>(context.Parameters, StringComparer.OrdinalIgnoreCase);
+        foreach (var (k, v) in values) context.Parameters[k] = v;
+        try { if (!string.IsNullOrWhiteSpace(sql)) Batch(sql, w, 0xFF); }
+        finally { context.Parameters.Clear(); foreach (var (k, v) in saved) context.Parameters[k] = v; }
+        if (doneToken == 0xFD) Tds.WriteDone(w, doneToken, 0x01, 0);
     }
 
     // INSERT INTO T [(columns)] EXEC proc ...: the result sets of the procedure go into T.

@@ -254,6 +254,8 @@ sealed partial class Session(TcpClient client)
     // Runs the statements of a batch; doneToken is DONE for a batch and DONEINPROC inside an RPC. Stops at the first error.
     void Batch(string sql, TdsWriter w, byte doneToken)
     {
+        // PostgreSQL takes no NUL character in a text (an empty Char parameter sends one)
+        sql = sql.Replace("\0", "");
         // GO ends a batch: each part runs on its own, and the first error stops the rest
         var parts = System.Text.RegularExpressions.Regex.Split(sql, @"^[ \t]*GO[ \t]*\r?$", System.Text.RegularExpressions.RegexOptions.Multiline | System.Text.RegularExpressions.RegexOptions.IgnoreCase);
         if (parts.Length > 1)
@@ -510,6 +512,7 @@ sealed partial class Session(TcpClient client)
     void Exec(List<Tok> t, TdsWriter w, byte doneToken)
     {
         var rest = t.SkipWhile(x => x.Kind == K.Space).Skip(1).SkipWhile(x => x.Kind == K.Space).ToList();
+        if (rest.Count > 0 && rest[0].IsSym("(")) { Dynamic(rest, w, doneToken); return; }
         int nameEnd = rest.FindIndex(x => !(x.Kind is K.Word or K.Quoted || x.IsSym(".")));
         if (nameEnd < 0) nameEnd = rest.Count;
         string written = string.Concat(rest.Take(nameEnd).Select(x => x.Text)).TrimStart('.');
@@ -521,6 +524,7 @@ sealed partial class Session(TcpClient client)
             TableCollations(table, w, doneToken);
             return;
         }
+        if (name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase)) { ExecuteSql(arguments, w, doneToken); return; }
         if (RunProcedure(name, arguments, w, doneToken)) return;
         using (var exists = new NpgsqlCommand("SELECT count(*) FROM pg_proc WHERE proname = lower(@name)", pg))
         {

@@ -252,6 +252,10 @@ namespace SqlServerStub.Tests
                     "    INSERT INTO Stub_Proc (Nombre, Activo, Monto) VALUES (@Nombre + '-' + CONVERT(varchar(5), @i), 1, ISNULL(@Monto, 0))\r\n" +
                     "    SET @i = @i + 1\r\n  END\r\n  IF @Veces > 1 SELECT COUNT(*) AS Total FROM Stub_Proc WHERE Nombre LIKE @Nombre + '-%'\r\n" +
                     "  ELSE SELECT @Nombre AS Solo\r\nEND\r\nGO");
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Proc_Quitar @Nombre varchar(50) AS\r\nIF @Nombre = '' RETURN\r\nDELETE FROM Stub_Proc WHERE Nombre = @Nombre\r\nGO");
+                Run(connection, "INSERT INTO Stub_Proc (Nombre, Activo) VALUES ('Borrar', 1)");
+                Run(connection, "EXEC dbo.Stub_Proc_Quitar 'Borrar'");
+                Assert.Equal(0, Select(connection, "SELECT COUNT(*) FROM Stub_Proc WHERE Nombre = 'Borrar\0'").Rows[0][0]);
                 var positional = Select(connection, " Exec dbo.Stub_Proc_Agregar 'Ana',3,2.5");
                 Assert.Equal("Total", positional.Columns[0].ColumnName);
                 Assert.Equal(3, positional.Rows[0][0]);
@@ -292,7 +296,9 @@ namespace SqlServerStub.Tests
                 Run(connection, "CREATE PROCEDURE dbo.Stub_Quitar @Lista varchar(100) AS\r\nSET NOCOUNT ON\r\nDELETE C FROM Stub_Copia C INNER JOIN dbo.Stub_Nombres(1) N ON N.Nombre = C.Nombre\r\nGO");
                 Run(connection, "EXEC dbo.Stub_Quitar ''");
                 Assert.Equal("c", Select(connection, "SELECT Nombre FROM Stub_Copia").Rows[0][0]);
-                Assert.Equal(1, Select(connection, "SELECT COUNT(*) FROM Stub_Copia").Rows[0][0]);
+                Assert.Equal(1, Select(connection, "DECLARE @s varchar(200) = 'SELECT COUNT(*) AS N FROM Stub_' + 'Copia WHERE Nombre = @n'\r\n" +
+                    "EXEC sp_executesql @s, N'@n varchar(10)', @n = 'c'").Rows[0]["N"]);
+                Assert.Equal("c", Select(connection, "EXEC ('SELECT Nombre FROM Stub_Copia')").Rows[0][0]);
             }
         }
 }

@@ -4,6 +4,9 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.EXPRESS
 Imports Xunit
 
+' Classes run one at a time: under MONO_IOMAP=all, Mono 6.8 can crash loading assemblies for several classes at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Connection to the SQL Server stand-in and the rows the tests prepare (companies 19000-19999).</summary>
 Public Module Base
     Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),

@@ -6,6 +6,9 @@ Imports WELVAVEX.Comunicacion
 Imports WELVAVEX.Inventario
 Imports Xunit
 
+' Classes run one at a time: under MONO_IOMAP=all, Mono 6.8 can crash loading assemblies for several classes at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Connection to the SQL Server stand-in and the rows the tests prepare (companies 25000-25999).</summary>
 Public Module Base
     Public ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),

@@ -4,6 +4,9 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Reportes
 Imports Xunit
 
+' Classes run one at a time: under MONO_IOMAP=all, Mono 6.8 can crash loading assemblies for several classes at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The reports open their own connection by system name (LDOPERACION), which with no setting in the
 ''' host's config comes from the registry, as on a server: the fixture writes
