@@ -338,3 +338,29 @@ Public Class DistribucionTests
         Assert.Equal(6.0, Existencia_CEDI(vEmpresa))
     End Sub
 End Class
+
+''' <summary>Checking a pre-invoice's stock before picking (TPrefacProforma.VerificarDisponible over INV_Prefactura_Verificar_Disp).</summary>
+Public Class PrefacturaTests
+
+    <Fact>
+    Public Sub Verificar_disponible_da_las_lineas_que_la_bodega_no_cubre()
+        Dim vEmpresa = Empresa_Nueva()
+        Existencias(vEmpresa)
+        Escalar("UPDATE Articulo_X_Bodega SET AxB_Comprometido = 2 WHERE Emp_Id = @p0", vEmpresa)
+        Escalar("INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) VALUES (@p0, 1, 1, 'B2', 50, 0)", vEmpresa)
+        For Each vLinea In {"1, 'A1', 9", "2, 'B2', 5"}
+            Escalar("INSERT INTO PV_Prefactura_Detalle (Emp_Id, Suc_Id, Prefactura_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad) SELECT @p0, 1, 40, " & vLinea, vEmpresa)
+        Next
+
+        Dim vPrefactura As New TPrefacProforma(Conexion())
+        Dim vParam As New ParamFilter()
+        vParam.Empresa = vEmpresa : vParam.Sucursal = 1 : vParam.Bodega = 1 : vParam.Id = 40
+        Assert.True(vPrefactura.VerificarDisponible(vParam), vPrefactura.MSG_Error)
+
+        ' A1 asks 9 where 10 exist and 2 are committed; B2 is covered.
+        Dim vFaltan = vPrefactura.Data.Tables("Articulos")
+        Assert.Equal(1, vFaltan.Rows.Count)
+        Assert.Equal("A1", CStr(vFaltan.Rows(0)("Articulo_Id")))
+        Assert.Equal(8.0, CDbl(vFaltan.Rows(0)("Disponible")))
+    End Sub
+End Class
