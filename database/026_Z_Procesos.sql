@@ -445,8 +445,8 @@ BEGIN
     LEFT JOIN PL_Puestos P ON P.id = E.Puesto
     WHERE A.Empresa = @Empresa AND E.ReportarA = @Empleado AND A.Gestion_Estado IN ('PE', 'EP')
       AND (@TipoSolicitud IS NULL OR @TipoSolicitud = '' OR A.Gestion_Tipo = @TipoSolicitud)
-      AND (@FechaDesde IS NULL OR @FechaDesde = '' OR A.Gestion_FechaDesde >= CONVERT(datetime, @FechaDesde))
-      AND (@FechaHasta IS NULL OR @FechaHasta = '' OR A.Gestion_FechaDesde <= CONVERT(datetime, @FechaHasta))
+      AND A.Gestion_FechaDesde >= CONVERT(datetime, CASE WHEN @FechaDesde IS NULL OR @FechaDesde = '' THEN '19000101' ELSE @FechaDesde END)
+      AND A.Gestion_FechaDesde <= CONVERT(datetime, CASE WHEN @FechaHasta IS NULL OR @FechaHasta = '' THEN '99991231' ELSE @FechaHasta END)
     ORDER BY A.Gestion_FechaSolicitud;
 END
 GO
@@ -464,8 +464,8 @@ BEGIN
     WHERE A.Empresa = @Empresa AND E.ReportarA = @Empleado AND A.Gestion_Estado NOT IN ('PE', 'EP', 'EL')
       AND (@Estado IS NULL OR @Estado = '' OR A.Gestion_Estado = @Estado)
       AND (@TipoSolicitud IS NULL OR @TipoSolicitud = '' OR A.Gestion_Tipo = @TipoSolicitud)
-      AND (@FechaDesde IS NULL OR @FechaDesde = '' OR A.Gestion_FechaDesde >= CONVERT(datetime, @FechaDesde))
-      AND (@FechaHasta IS NULL OR @FechaHasta = '' OR A.Gestion_FechaDesde <= CONVERT(datetime, @FechaHasta))
+      AND A.Gestion_FechaDesde >= CONVERT(datetime, CASE WHEN @FechaDesde IS NULL OR @FechaDesde = '' THEN '19000101' ELSE @FechaDesde END)
+      AND A.Gestion_FechaDesde <= CONVERT(datetime, CASE WHEN @FechaHasta IS NULL OR @FechaHasta = '' THEN '99991231' ELSE @FechaHasta END)
     ORDER BY A.Gestion_FechaSolicitud DESC;
 END
 GO
@@ -484,8 +484,8 @@ BEGIN
     LEFT JOIN PL_Puestos P ON P.id = E.Puesto
     WHERE A.Empresa = @Empresa AND E.ReportaAJefe = @Empleado AND A.Gestion_Estado IN ('PE', 'EP')
       AND (@TipoSolicitud IS NULL OR @TipoSolicitud = '' OR A.Gestion_Tipo = @TipoSolicitud)
-      AND (@FechaDesde IS NULL OR @FechaDesde = '' OR A.Gestion_FechaDesde >= CONVERT(datetime, @FechaDesde))
-      AND (@FechaHasta IS NULL OR @FechaHasta = '' OR A.Gestion_FechaDesde <= CONVERT(datetime, @FechaHasta))
+      AND A.Gestion_FechaDesde >= CONVERT(datetime, CASE WHEN @FechaDesde IS NULL OR @FechaDesde = '' THEN '19000101' ELSE @FechaDesde END)
+      AND A.Gestion_FechaDesde <= CONVERT(datetime, CASE WHEN @FechaHasta IS NULL OR @FechaHasta = '' THEN '99991231' ELSE @FechaHasta END)
     ORDER BY A.Gestion_FechaSolicitud;
 END
 GO
@@ -503,8 +503,8 @@ BEGIN
     WHERE A.Empresa = @Empresa AND E.ReportaAJefe = @Empleado AND A.Gestion_Estado NOT IN ('PE', 'EP', 'EL')
       AND (@Estado IS NULL OR @Estado = '' OR A.Gestion_Estado = @Estado)
       AND (@TipoSolicitud IS NULL OR @TipoSolicitud = '' OR A.Gestion_Tipo = @TipoSolicitud)
-      AND (@FechaDesde IS NULL OR @FechaDesde = '' OR A.Gestion_FechaDesde >= CONVERT(datetime, @FechaDesde))
-      AND (@FechaHasta IS NULL OR @FechaHasta = '' OR A.Gestion_FechaDesde <= CONVERT(datetime, @FechaHasta))
+      AND A.Gestion_FechaDesde >= CONVERT(datetime, CASE WHEN @FechaDesde IS NULL OR @FechaDesde = '' THEN '19000101' ELSE @FechaDesde END)
+      AND A.Gestion_FechaDesde <= CONVERT(datetime, CASE WHEN @FechaHasta IS NULL OR @FechaHasta = '' THEN '99991231' ELSE @FechaHasta END)
     ORDER BY A.Gestion_FechaSolicitud DESC;
 END
 GO
