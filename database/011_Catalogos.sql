@@ -146,6 +146,7 @@ CREATE TABLE Articulo (
     Articulo_Variable bit NOT NULL DEFAULT 0,
     Articulo_Variable_Conjunto varchar(255) NOT NULL DEFAULT '',
     Consecutivo bigint IDENTITY(1,1) NOT NULL,
+    Articulo_Distribucion_CEDI bit NULL,
     Articulo_Fec_Inclusion datetime NULL,
     Articulo_Proveedor_Principal int NULL,
     Equivalente_Id varchar(255) NULL,

@@ -168,7 +168,7 @@ GO
 -- TEcoArticuloSugerido.vb:101
 CREATE TABLE Eco_Articulo_Sugerido (
     Emp_Id int NULL,
-    Sustituto_Id int NULL,
+    Sustituto_Id varchar(50) NULL,
     Articulo_Id varchar(255) NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Consecutivo bigint NULL
@@ -475,5 +475,13 @@ CREATE TABLE Promocion_Termino_Condicion (
     Termino_Tipo int NULL,
     Termino_Mensaje varchar(255) NULL,
     Termino_Fec_Actualizacion datetime NULL
+)
+GO
+-- Tablas_Maestras.vb:223
+CREATE TABLE Eco_Venta_Historial_Estado (
+    Venta_Id int NULL,
+    Venta_Estado varchar(10) NULL,
+    Estado_Fecha datetime NULL,
+    Estado_Comentario varchar(500) NULL
 )
 GO

@@ -101,6 +101,7 @@ GO
 -- TRepartidor (Repartidor_Asignado_Orden, Repartidor_En_Orden) read; the order classes of other
 -- parts add theirs with ALTER TABLE.
 CREATE TABLE Exp_Orden_Encabezado_Par (
+    Orden_Tipo_Entrega varchar(255) NULL,
     Orden_Fec_Factura datetime NULL,
     Orden_Usuario_Factura varchar(255) NULL,
     Orden_Fec_Terminada datetime NULL,
@@ -163,7 +164,6 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
     Orden_Nivel1_Nombre varchar(255) NULL,
     Orden_Ubicacion_Num_Localidad varchar(255) NULL,
     Orden_Num_SubOrdenes int NULL,
-    Orden_Tipo_Entrega varchar(255) NULL,
     Orden_Fec_Pospuesto datetime NULL,
     Eco_Venta_Id bigint NULL,
     Orden_Cubicaje_Total float NULL,

@@ -3,6 +3,7 @@
 -- (TParametrosGeneral.Load).
 
 CREATE TABLE Parametro_Generales (
+    Nivel varchar(100) NULL,
     Parametro_Nombre varchar(100) NOT NULL PRIMARY KEY,
     Parametro_Valor varchar(max) NULL
 )
@@ -168,40 +169,40 @@ GO
 
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora (
-    Aseguradora_Id int NULL,
-    Emp_Id smallint NULL,
+    Aseguradora_Nombre varchar(255) NULL,
     Aseguradora_Activa bit NULL,
-    Aseguradora_Acumula_Monedero bit NULL,
-    Aseguradora_Copago_Desc_Financiero bit NULL,
-    Aseguradora_Descuento_Articulo bit NULL,
-    Aseguradora_Descuento_Nota bit NULL,
-    Aseguradora_Digita_Poliza_No_Existe bit NULL,
-    Aseguradora_Fec_Actualizacion datetime NULL,
-    Aseguradora_Formula_Copago int NULL,
-    Aseguradora_Imprime_Copago bit NULL,
+    Usuario_Id int NULL,
+    GrupoObs_Id int NULL,
     Aseguradora_Imprime_Ticket bit NULL,
     Aseguradora_Interfaz_Externa bit NULL,
-    Aseguradora_Nombre varchar(255) NULL,
     Aseguradora_Nombre_Interfaz varchar(255) NULL,
-    Aseguradora_Password_Interfaz varchar(255) NULL,
-    Aseguradora_Publicacion_Interfaz int NULL,
-    Aseguradora_SubDoc_Defecto bit NULL,
     Aseguradora_URL_Interfaz varchar(255) NULL,
     Aseguradora_Usuario_Interfaz varchar(255) NULL,
+    Aseguradora_Password_Interfaz varchar(255) NULL,
+    Aseguradora_Publicacion_Interfaz int NULL,
+    Aseguradora_Fec_Actualizacion datetime NULL,
+    Aseguradora_Copago_Desc_Financiero bit NULL,
+    Aseguradora_Digita_Poliza_No_Existe bit NULL,
+    Aseguradora_Formula_Copago int NULL,
+    Aseguradora_Acumula_Monedero bit NULL,
     Doc_Id int NULL,
-    GrupoObs_Id int NULL,
     SubDoc_Id int NULL,
-    Usuario_Id int NULL
+    Aseguradora_SubDoc_Defecto bit NULL,
+    Aseguradora_Descuento_Articulo bit NULL,
+    Aseguradora_Descuento_Nota bit NULL,
+    Aseguradora_Imprime_Copago bit NULL,
+    Aseguradora_Id int NULL,
+    Emp_Id smallint NULL
 )
 GO
 
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora_Articulo (
+    ArticuloAseg_Fec_Actualizacion datetime NULL,
+    Aseguradora_Articulo_Id int NULL,
     Aseguradora_Id int NULL,
     Aseguradora_Articulo_Descuento float NULL,
-    Articulo_Id varchar(255) NULL,
-    ArticuloAseg_Fec_Actualizacion datetime NULL,
-    Aseguradora_Articulo_Id int NULL
+    Articulo_Id varchar(255) NULL
 )
 GO
 
@@ -439,6 +440,7 @@ GO
 
 -- TRetiroCaja.vb:194 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro (
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -507,6 +509,8 @@ GO
 
 -- TRetiroCaja.vb:1008 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Monedas (
+    Retiro_Estado varchar(255) NULL,
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -520,6 +524,8 @@ GO
 
 -- TRetiroCaja.vb:1054 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Tarjetas (
+    Retiro_Estado varchar(255) NULL,
+    Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
     Caja_id int NULL,
@@ -756,93 +762,102 @@ GO
 
 -- TFacturaLinea.16.vb:25
 CREATE TABLE Cliente_Frecuente (
+    CF_Fec_Actualizacion datetime NULL,
+    CF_Nombre varchar(255) NULL,
+    CF_Monto_Minimo float NULL,
+    CF_Punto_Valor float NULL,
+    CF_Rebajar bit NULL,
     CF_id int NULL,
     CF_Punto_Costo float NULL,
     CF_Punto_Minimo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_Fecha_inicial datetime NULL,
-    CF_Fecha_final datetime NULL,
-    CF_Fec_Actualizacion datetime NULL,
-    CF_Monto_Minimo float NULL,
-    CF_Nombre varchar(255) NULL,
-    CF_Punto_Valor float NULL,
-    CF_Rebajar bit NULL
+    CF_Fecha_final datetime NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:63
 CREATE TABLE Cliente_Frecuente_Articulos (
+    CF_Fec_Actualizacion datetime NULL,
     CF_Tipo varchar(255) NULL,
     Emp_id smallint NULL,
     CF_id int NULL,
-    Articulo_id varchar(255) NULL,
-    CF_Fec_Actualizacion datetime NULL
+    Articulo_id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:66
 CREATE TABLE Cliente_Frecuente_Sucursal (
+    CF_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     CF_id int NULL,
-    Suc_id smallint NULL,
-    CF_Fec_Actualizacion datetime NULL
+    Suc_id smallint NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:35
 CREATE TABLE Cliente_Frecuente_Tarjeta (
-    Emp_Id smallint NULL,
-    CF_id int NULL,
-    CF_Tarjeta_Id varchar(255) NULL,
-    CF_Tarjeta_Apdo varchar(255) NULL,
+    Cliente_Id bigint NULL,
+    CF_Tarjeta_Estado varchar(255) NULL,
+    CF_Tarjeta_Nombre varchar(255) NULL,
     CF_Tarjeta_Cedula varchar(255) NULL,
-    CF_Tarjeta_Celular varchar(255) NULL,
+    CF_Tarjeta_Apdo varchar(255) NULL,
     CF_Tarjeta_Direccion varchar(255) NULL,
     CF_Tarjeta_Email varchar(255) NULL,
-    CF_Tarjeta_Estado varchar(255) NULL,
+    CF_Tarjeta_Celular varchar(255) NULL,
     CF_Tarjeta_Fax varchar(255) NULL,
+    CF_Tarjeta_Telefono varchar(255) NULL,
     CF_Tarjeta_Fec_Actualizacion datetime NULL,
-    CF_Tarjeta_Nombre varchar(255) NULL,
     CF_Tarjeta_Punto_Gl_Canjeado bigint NULL,
     CF_Tarjeta_Punto_Gl_Ganado bigint NULL,
     CF_Tarjeta_Punto_Lc_Canjeado bigint NULL,
     CF_Tarjeta_Punto_Lc_Ganado bigint NULL,
-    CF_Tarjeta_Telefono varchar(255) NULL,
-    Cliente_Id bigint NULL
+    Emp_Id smallint NULL,
+    CF_id int NULL,
+    CF_Tarjeta_Id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.4.vb:178
 CREATE TABLE Comision_Detalle (
+    Comision_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
     Comision_Monto float NULL,
-    Comision_Id int NULL,
-    Comision_Fec_Actualizacion datetime NULL
+    Comision_Id int NULL
 )
 GO
 
 
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
-    Afiliado_Saldo float NULL,
-    Convenio_Afiliado_Id int NULL,
     Afiliado_Activo int NULL,
     Convenio_Id int NULL,
     Afiliado_Nombre varchar(200) NULL,
+    Afiliado_Identificacion varchar(255) NULL,
+    Parentesco_Id int NULL,
+    Afiliado_Monto_Maximo float NULL,
     Afiliado_Numero_Carne varchar(200) NULL,
-    Parentesco_Id int NULL
+    Usuario_Id int NULL,
+    Convenio_Afiliado_Fec_Actualizacion datetime NULL,
+    Afiliado_Saldo float NULL,
+    Convenio_Afiliado_Id int NULL
 )
 GO
 
 -- TRetiroCaja.vb:1141
 CREATE TABLE Denominacion (
+    Denominacion_Fec_Actualizacion datetime NULL,
     Denominacion_Id float NULL,
-    Denominacion_Valor float NULL,
-    Denominacion_Fec_Actualizacion datetime NULL
+    Denominacion_Valor float NULL
 )
 GO
+
+
+
+
+
 
 
 
@@ -852,18 +867,20 @@ GO
 
 -- TFacturaLinea.12.vb:167
 CREATE TABLE Descuento_Venta_Marca_Comercial (
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Marca_Comercial_Id int NULL,
     Emp_Id smallint NULL,
-    Descuento_Id int NULL,
-    Consecutivo int NULL,
-    Descuento_Fec_Actualizacion datetime NULL
+    Descuento_Id int NULL
 )
 GO
 
 
 
+
 -- TFacturaLinea.11.vb:118
 CREATE TABLE Descuento_Venta_Tarjetas (
+    Descuento_Fec_Actualizacion datetime NULL,
     Tarjeta_Porc_Desc float NULL,
     Emp_id smallint NULL,
     Descuento_ID int NULL,
@@ -871,11 +888,11 @@ CREATE TABLE Descuento_Venta_Tarjetas (
     Articulo_ID varchar(255) NULL,
     Categoria_Id int NULL,
     Depto_Id int NULL,
-    Descuento_Fec_Actualizacion datetime NULL,
     Descuento_Porcentaje float NULL,
     Prov_Id int NULL
 )
 GO
+
 
 
 
@@ -1135,6 +1152,8 @@ GO
 
 -- TFactura.4.vb:225
 CREATE TABLE Exp_Orden_Servicio_Par (
+    Servicio_Monto float NULL,
+    Servicio_Impuesto decimal(18,4) NULL,
     Servicio_Total float NULL,
     Emp_Id smallint NULL,
     CC_Id int NULL,
@@ -1206,6 +1225,14 @@ GO
 
 -- TFactura.11.vb:217
 CREATE TABLE Exp_SubOrden_Detalle_Par (
+    Detalle_Facturar decimal(18,4) NULL,
+    Detalle_Precio_Unit decimal(18,4) NULL,
+    Detalle_Precio_Original decimal(18,4) NULL,
+    Detalle_Cantidad_Picking float NULL,
+    Estatus_Picking varchar(255) NULL,
+    Usuario_Id_Picking varchar(255) NULL,
+    Detalle_Fec_Picking datetime NULL,
+    Detalle_Pedido_Sucursal int NULL,
     Suc_Id smallint NULL,
     Detalle_Pedido varchar(255) NULL,
     Emp_id smallint NULL,
@@ -1233,6 +1260,15 @@ GO
 
 -- TFactura.11.vb:235 (first seen in 025)
 CREATE TABLE Exp_Suborden_Encabezado_Par (
+    Suborden_Total int NULL,
+    Suborden_Fec_Activar datetime NULL,
+    Suborden_Fec_Despacho datetime NULL,
+    Suborden_Mov_Bodega int NULL,
+    Suborden_Mov_Id int NULL,
+    Suborden_Fec_Imprime datetime NULL,
+    Estatus_Picking varchar(255) NULL,
+    Usuario_Id_Picking varchar(255) NULL,
+    Suborden_Fec_Picking datetime NULL,
     Estatus_Id varchar(255) NULL,
     Emp_Id smallint NULL,
     CC_Id int NULL,
@@ -1243,6 +1279,15 @@ GO
 
 -- TFactura.11.vb:220
 CREATE TABLE Exp_Ubicacion (
+    CC_Id int NULL,
+    Zona_Id int NULL,
+    Ubicacion_Ecommerce bit NULL,
+    Ubicacion_Ultimo_CI varchar(255) NULL,
+    Ubicacion_Ultimo_RFC varchar(255) NULL,
+    Ubicacion_Fec_Actualizacion datetime NULL,
+    Latitud float NULL,
+    Longitud float NULL,
+    Ubicacion_eMail varchar(255) NULL,
     Ubicacion_Ultima_Orden int NULL,
     Emp_Id int NULL,
     Ubicacion_Id int NULL,
@@ -1262,8 +1307,7 @@ CREATE TABLE Exp_Ubicacion (
     Ubicacion_Codigo_Postal varchar(255) NULL,
     Ubicacion_Principal bit NULL,
     Ubicacion_Telefono varchar(255) NULL,
-    Ubicacion_Direccion_Id int NULL,
-    CC_Id int NULL
+    Ubicacion_Direccion_Id int NULL
 )
 GO
 
@@ -1408,6 +1452,7 @@ GO
 
 -- TFactura.27.vb:101
 CREATE TABLE Factura_Detalle_Serie (
+    Factura_Fecha datetime NULL,
     Emp_id smallint NULL,
     Tipodoc_id smallint NULL,
     Suc_id smallint NULL,
@@ -1419,8 +1464,7 @@ CREATE TABLE Factura_Detalle_Serie (
     Detalle_Fecha datetime NULL,
     Detalle_Devuelto bit NULL,
     Detalle_Fecha_Dev datetime NULL,
-    Detalle_DiasGarantia int NULL,
-    Factura_Fecha datetime NULL
+    Detalle_DiasGarantia int NULL
 )
 GO
 
@@ -1467,6 +1511,8 @@ GO
 
 -- TFactura.30.vb:100
 CREATE TABLE Factura_Detalle_Servicio_Impuesto (
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL,
     Emp_Id smallint NULL,
     TipoDoc_id smallint NULL,
     Suc_Id smallint NULL,
@@ -1509,15 +1555,17 @@ GO
 
 -- TApartadoEncabezado.2.vb:298
 CREATE TABLE Factura_Observacion_Columna (
+    Observ_Columna_Fec_Actualizacion datetime NULL,
     Observ_Columna_Id int NULL,
     Observ_Columna_Nombre varchar(255) NULL,
-    Observ_Id int NULL,
-    Observ_Columna_Fec_Actualizacion datetime NULL
+    Observ_Id int NULL
 )
 GO
 
 -- TApartadoEncabezado.2.vb:242
 CREATE TABLE Factura_Observacion_Custom (
+    Observ_Activo bit NULL,
+    Observ_Custom_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     TipoDoc_id smallint NULL,
     Suc_Id smallint NULL,
@@ -1527,9 +1575,7 @@ CREATE TABLE Factura_Observacion_Custom (
     FacObs_Valor float NULL,
     GrupoObs_Tipo varchar(255) NULL,
     Observ_Custom_Nombre varchar(255) NULL,
-    Observ_Custom_Id int NULL,
-    Observ_Activo bit NULL,
-    Observ_Custom_Fec_Actualizacion datetime NULL
+    Observ_Custom_Id int NULL
 )
 GO
 
@@ -1551,21 +1597,21 @@ GO
 
 -- TFacturaLinea.2.vb:55
 CREATE TABLE Impuesto_Exento_Cliente (
+    Impuesto_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Impuesto_id int NULL,
     Cliente_id int NULL,
-    Consecutivo int NULL,
-    Impuesto_Fec_Actualizacion datetime NULL
+    Consecutivo int NULL
 )
 GO
 
 -- TFacturaLinea.2.vb:60
 CREATE TABLE Impuesto_Exento_Tipo_Cliente (
+    Impuesto_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Impuesto_id int NULL,
     Tipo_id int NULL,
-    Consecutivo int NULL,
-    Impuesto_Fec_Actualizacion datetime NULL
+    Consecutivo int NULL
 )
 GO
 
@@ -1584,41 +1630,43 @@ GO
 
 -- TFacturaLinea.7.vb:45
 CREATE TABLE Inv_Posicion_Y (
+    Posicion_Y_Fec_Actualizacion datetime NULL,
+    Impresor_Id int NULL,
     Posicion_Y_Nombre int NULL,
     Emp_ID smallint NULL,
     Suc_Id smallint NULL,
     Bodega_Id int NULL,
     Posicion_X_Id int NULL,
-    Posicion_Y_Id int NULL,
-    Impresor_Id int NULL,
-    Posicion_Y_Fec_Actualizacion datetime NULL
+    Posicion_Y_Id int NULL
 )
 GO
 
 -- TFacturaLinea.7.vb:48
 CREATE TABLE Inv_Posicion_Z (
+    Posicion_Z_Ocupada bit NULL,
+    Posicion_Z_Cubicaje float NULL,
+    Posicion_Z_Cubicaje_Ocupado float NULL,
+    Unidad_Id_Volumen int NULL,
+    Posicion_Z_Largo float NULL,
+    Posicion_Z_Ancho float NULL,
+    Posicion_Z_Alto float NULL,
+    Unidad_Id_Longitud int NULL,
+    Posicion_Z_Fec_Actualizacion datetime NULL,
+    Impresor_Id int NULL,
     Posicion_Z_Nombre int NULL,
     Emp_ID smallint NULL,
     Suc_Id smallint NULL,
     Bodega_Id int NULL,
     Posicion_X_Id int NULL,
     Posicion_Y_Id int NULL,
-    Posicion_Z_Id int NULL,
-    Impresor_Id int NULL,
-    Posicion_Z_Alto float NULL,
-    Posicion_Z_Ancho float NULL,
-    Posicion_Z_Cubicaje float NULL,
-    Posicion_Z_Cubicaje_Ocupado float NULL,
-    Posicion_Z_Fec_Actualizacion datetime NULL,
-    Posicion_Z_Largo float NULL,
-    Posicion_Z_Ocupada bit NULL,
-    Unidad_Id_Longitud int NULL,
-    Unidad_Id_Volumen int NULL
+    Posicion_Z_Id int NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:22
 CREATE TABLE Laboratorio_Descuento_Venta (
+    Casa_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL,
     Laboratorio_Global bit NULL,
     Laboratorio_Monto float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
@@ -1637,77 +1685,77 @@ CREATE TABLE Laboratorio_Descuento_Venta (
     Laboratorio_Dia4 bit NULL,
     Laboratorio_Dia5 bit NULL,
     Laboratorio_Dia6 bit NULL,
-    Laboratorio_Dia7 bit NULL,
-    Casa_Id int NULL,
-    Laboratorio_Fec_Actualizacion datetime NULL
+    Laboratorio_Dia7 bit NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:23
 CREATE TABLE Laboratorio_Descuento_Venta_Articulo (
+    Laboratorio_Fec_Actualizacion datetime NULL,
+    Laboratorio_Descuento_Venta_Articulo_Id int NULL,
     Laboratorio_Porcentaje float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
-    Articulo_id varchar(255) NULL,
-    Laboratorio_Descuento_Venta_Articulo_Id int NULL,
-    Laboratorio_Fec_Actualizacion datetime NULL
+    Articulo_id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:33
 CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
-    Laboratorio_Descuento_Venta_Id int NULL,
-    Cliente_Id int NULL,
-    Aseguradora_Id int NULL,
     Cadena_Id int NULL,
+    Laboratorio_Fec_Actualizacion datetime NULL,
+    Aseguradora_Id int NULL,
     Laboratorio_Descuento_Venta_Cadena_Id int NULL,
-    Laboratorio_Fec_Actualizacion datetime NULL
+    Laboratorio_Descuento_Venta_Id int NULL,
+    Cliente_Id int NULL
 )
 GO
 
 -- TSincronizacion.vb:1358 (first seen in 029)
 CREATE TABLE Marca_Comercial (
+    Marca_Nombre varchar(255) NULL,
+    Marca_Razon_Social varchar(255) NULL,
+    Marca_Identificacion varchar(255) NULL,
+    Marca_Direccion varchar(255) NULL,
+    Marca_Telefono varchar(255) NULL,
+    Marca_Email varchar(255) NULL,
+    Marca_Fec_Actualizacion datetime NULL,
+    Marca_Permiso_DGI varchar(255) NULL,
+    Marca_Logo_Path varchar(255) NULL,
+    Marca_Logo_Pie_Path varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Articulo_Activo_Venta bit NULL,
     Marca_Comercial_Id int NULL,
-    Promocion_Cupon_Id int NULL,
-    Marca_Direccion varchar(255) NULL,
-    Marca_Email varchar(255) NULL,
-    Marca_Fec_Actualizacion datetime NULL,
-    Marca_Identificacion varchar(255) NULL,
-    Marca_Logo_Path varchar(255) NULL,
-    Marca_Logo_Pie_Path varchar(255) NULL,
-    Marca_Nombre varchar(255) NULL,
-    Marca_Permiso_DGI varchar(255) NULL,
-    Marca_Razon_Social varchar(255) NULL,
-    Marca_Telefono varchar(255) NULL
+    Promocion_Cupon_Id int NULL
 )
 GO
 
 
 -- TFacturaLinea.15.vb:168
 CREATE TABLE Monedero_Plan_Articulo_Excluido (
+    Monedero_Plan_Art_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Monedero_id int NULL,
-    Articulo_Id varchar(255) NULL,
-    Consecutivo int NULL,
-    Monedero_Plan_Art_Fec_Actualizacion datetime NULL
+    Articulo_Id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.15.vb:161
 CREATE TABLE Monedero_Plan_Articulos (
+    Monedero_Fec_Actualizacion datetime NULL,
+    Monedero_Plan_Articulos datetime NULL,
     Emp_id smallint NULL,
     Monedero_id int NULL,
     Articulo_id varchar(255) NULL,
-    Monedero_Porcentaje float NULL,
-    Monedero_Fec_Actualizacion datetime NULL,
-    Monedero_Plan_Articulos datetime NULL
+    Monedero_Porcentaje float NULL
 )
 GO
 
 -- TFacturaLinea.15.vb:40
 CREATE TABLE Monedero_Plan_Categorias (
+    Monedero_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Monedero_Id int NULL,
     Monedero_Porcentaje float NULL,
@@ -1715,23 +1763,23 @@ CREATE TABLE Monedero_Plan_Categorias (
     SubCategoria_Id int NULL,
     SubCategoria2_Id int NULL,
     SubCategoria3_Id int NULL,
-    SubCategoria4_Id int NULL,
-    Consecutivo int NULL,
-    Monedero_Fec_Actualizacion datetime NULL
+    SubCategoria4_Id int NULL
 )
 GO
 
 -- TFacturaLinea.15.vb:154
 CREATE TABLE Monedero_Plan_Sucursal (
+    Monedero_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Monedero_id int NULL,
-    Suc_id smallint NULL,
-    Monedero_Fec_Actualizacion datetime NULL
+    Suc_id smallint NULL
 )
 GO
 
 -- TFacturaLinea.14.vb:105
 CREATE TABLE Promocion_Cupon (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Cliente_Id int NULL,
     Promocion_Cupon_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Cupon_Tipo varchar(255) NULL,
@@ -1748,14 +1796,14 @@ CREATE TABLE Promocion_Cupon (
     Promocion_Dia4 bit NULL,
     Promocion_Dia5 bit NULL,
     Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL,
-    Cliente_Id int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Dia7 bit NULL
 )
 GO
 
 -- TFacturaLinea.14.vb:135
 CREATE TABLE Promocion_Cupon_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Articulo_Id varchar(255) NULL,
     Promocion_Cupon_Descuento float NULL,
     Promocion_Cupon_Porcentaje float NULL,
@@ -1763,30 +1811,28 @@ CREATE TABLE Promocion_Cupon_Articulo (
     Promocion_Cupon_Piezas_Base varchar(255) NULL,
     Promocion_Cupon_Piezas_Nocobradas varchar(255) NULL,
     Emp_Id smallint NULL,
-    Promocion_Cupon_Id int NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Cupon_Id int NULL
 )
 GO
 
 -- TFacturaLinea.12.vb:215
 CREATE TABLE Promocion_Cupon_Cliente (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
+    Cliente_Nombre varchar(255) NULL,
     Cliente_Id int NULL,
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL,
-    Aduana_id int NULL,
-    Cliente_Nombre varchar(255) NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Aduana_id int NULL
 )
 GO
 
 -- TFacturaLinea.14.vb:132
 CREATE TABLE Promocion_Cupon_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Promocion_Cupon_Id int NULL,
-    Suc_Id smallint NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Suc_Id smallint NULL
 )
 GO
 
@@ -1801,6 +1847,14 @@ GO
 
 -- TFacturaLinea.14.vb:10
 CREATE TABLE Promocion_Diaria (
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
     Promocion_id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Precio float NULL,
@@ -1809,30 +1863,23 @@ CREATE TABLE Promocion_Diaria (
     Promocion_Fecha_Final datetime NULL,
     Promocion_Hora_Inicio datetime NULL,
     Promocion_Hora_Final datetime NULL,
-    Promocion_Dia varchar(255) NULL,
-    Promocion_Dia1 bit NULL,
-    Promocion_Dia2 bit NULL,
-    Promocion_Dia3 bit NULL,
-    Promocion_Dia4 bit NULL,
-    Promocion_Dia5 bit NULL,
-    Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Dia varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.14.vb:27
 CREATE TABLE Promocion_Diaria_Sucursal (
+    Consecutivo int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Suc_id smallint NULL,
-    Promocion_id int NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_id int NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:23
 CREATE TABLE Promocion_Patrocinador (
+    Promocion_Fec_Actualizacion datetime NULL,
     Promocion_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
     Promocion_Cantidad_Cupones float NULL,
@@ -1851,40 +1898,47 @@ CREATE TABLE Promocion_Patrocinador (
     Promocion_Dia4 bit NULL,
     Promocion_Dia5 bit NULL,
     Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Dia7 bit NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:56
 CREATE TABLE Promocion_Patrocinador_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Promocion_Id int NULL,
-    Articulo_Id varchar(255) NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Articulo_Id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:52
 CREATE TABLE Promocion_Patrocinador_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Promocion_Id int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Id int NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:109
 CREATE TABLE Promocion_Reglamento (
-    Promocion_Id int NULL,
-    Emp_id smallint NULL,
+    Promocion_Orden int NULL,
     Promocion_Fec_Actualizacion datetime NULL,
-    Promocion_Orden int NULL
+    Promocion_Id int NULL,
+    Emp_id smallint NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Promocion_Dia1 bit NULL,
+    Promocion_Dia2 bit NULL,
+    Promocion_Dia3 bit NULL,
+    Promocion_Dia4 bit NULL,
+    Promocion_Dia5 bit NULL,
+    Promocion_Dia6 bit NULL,
+    Promocion_Dia7 bit NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
@@ -1898,90 +1952,82 @@ CREATE TABLE Promocion_Volumen (
     Promocion_Fecha_Final datetime NULL,
     Promocion_Hora_Inicio datetime NULL,
     Promocion_Hora_Final datetime NULL,
-    Promocion_Dia varchar(255) NULL,
-    Promocion_Dia1 bit NULL,
-    Promocion_Dia2 bit NULL,
-    Promocion_Dia3 bit NULL,
-    Promocion_Dia4 bit NULL,
-    Promocion_Dia5 bit NULL,
-    Promocion_Dia6 bit NULL,
-    Promocion_Dia7 bit NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Dia varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:184
 CREATE TABLE Promocion_Volumen_Articulo (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
-    Articulo_id varchar(255) NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Articulo_id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:292
 CREATE TABLE Promocion_Volumen_Cliente (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
-    Cliente_Id int NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Cliente_Id int NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:177
 CREATE TABLE Promocion_Volumen_Rango (
+    Rango_Id int NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
     Rango_Cantidad float NULL,
     Rango_Cantidad_Final float NULL,
-    Rango_Porcentaje float NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL,
-    Rango_Id int NULL
+    Rango_Porcentaje float NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen_Sucursal (
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Promocion_Id int NULL,
-    Consecutivo int NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Promocion_Id int NULL
 )
 GO
 
 -- TFacturaLinea.13.vb:317
 CREATE TABLE Promocion_Volumen_Tipo_Cliente (
+    Promocion_Activo bit NULL,
+    Promocion_Fec_Actualizacion datetime NULL,
+    Consecutivo int NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
-    Tipo_Cliente_Id int NULL,
-    Consecutivo int NULL,
-    Promocion_Activo bit NULL,
-    Promocion_Fec_Actualizacion datetime NULL
+    Tipo_Cliente_Id int NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:227
 CREATE TABLE PV_Alerta_Articulo (
-    PV_Alerta_Id int NULL,
-    Articulo_Id varchar(255) NULL,
-    Emp_Id int NULL,
     PV_Alerta_Articulo_Fec_Actualizacion datetime NULL,
     PV_Alerta_Articulo_Id int NULL,
-    PV_Alerta_Fec_Actualizacion datetime NULL
+    Emp_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Id int NULL,
+    Articulo_Id varchar(255) NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:225
 CREATE TABLE PV_Alerta_Sucursal (
-    PV_Alerta_Id int NULL,
-    Sucursal_Id int NULL,
-    PV_Alerta_Fec_Actualizacion datetime NULL,
     PV_Alerta_Sucursal_Fec_Actualizacion datetime NULL,
-    PV_Alerta_Sucursal_Id int NULL
+    PV_Alerta_Sucursal_Id int NULL,
+    PV_Alerta_Fec_Actualizacion datetime NULL,
+    PV_Alerta_Id int NULL,
+    Sucursal_Id int NULL
 )
 GO
 
@@ -2022,6 +2068,7 @@ CREATE TABLE PV_Bonificacion_Detalle (
     BD_Fec_Actualizacion datetime NULL
 )
 GO
+
 
 
 
@@ -2320,23 +2367,23 @@ GO
 
 -- TDevolucion.2.vb:172 (first seen in 025)
 CREATE TABLE PV_Servicio_Impuesto (
-    Emp_Id smallint NULL,
-    Servicio_Id int NULL,
-    Impuesto_Id int NULL,
+    SI_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
     Impuesto_Nombre varchar(255) NULL,
-    SI_Fec_Actualizacion datetime NULL
+    Emp_Id smallint NULL,
+    Servicio_Id int NULL,
+    Impuesto_Id int NULL
 )
 GO
 
 -- TFacturaLinea.16.vb:202
 CREATE TABLE PV_Tipo_Alerta (
+    PV_Tipo_Alerta_Activa bit NULL,
+    PV_Tipo_Alerta_Fec_Actualizacion datetime NULL,
     PV_Tipo_Alerta_Id int NULL,
     Emp_Id smallint NULL,
     PV_Tipo_Alerta_Prioridad varchar(255) NULL,
-    PV_Tipo_Alerta_Nombre varchar(255) NULL,
-    PV_Tipo_Alerta_Activa bit NULL,
-    PV_Tipo_Alerta_Fec_Actualizacion datetime NULL
+    PV_Tipo_Alerta_Nombre varchar(255) NULL
 )
 GO
 
@@ -2474,13 +2521,13 @@ GO
 
 -- TOperacionCaja.9.vb:179 (first seen in 025)
 CREATE TABLE Tarjeta (
-    Emp_id smallint NULL,
-    Tarjeta_id int NULL,
-    Tarjeta_Nombre varchar(255) NULL,
-    Codigo_Interfaz varchar(255) NULL,
     Tarjeta_Activa bit NULL,
     Tarjeta_Fec_Actualizacion datetime NULL,
-    Tarjeta_Porcentaje float NULL
+    Codigo_Interfaz varchar(255) NULL,
+    Tarjeta_Porcentaje float NULL,
+    Emp_id smallint NULL,
+    Tarjeta_id int NULL,
+    Tarjeta_Nombre varchar(255) NULL
 )
 GO
 
@@ -2789,6 +2836,7 @@ GO
 
 -- TApartado.vb:1306
 CREATE TABLE Ticket_Detalle_Serie (
+    Factura_Fecha datetime NULL,
     Emp_id smallint NULL,
     Tipodoc_id smallint NULL,
     Suc_id smallint NULL,
@@ -2877,11 +2925,11 @@ GO
 
 -- TRetiroCaja.vb:363
 CREATE TABLE Tipo_Gasto_X_Sucursal (
+    TGS_Fec_Actualizacion datetime NULL,
     TGS_MontoMaximo float NULL,
     Emp_Id smallint NULL,
     TipoGasto_Id int NULL,
-    Suc_Id smallint NULL,
-    TGS_Fec_Actualizacion datetime NULL
+    Suc_Id smallint NULL
 )
 GO
 
@@ -2900,22 +2948,29 @@ GO
 
 -- TPreventa.10.vb:24 (first seen in 025)
 CREATE TABLE Unidad (
-    Unidad_Simbolo varchar(255) NULL,
-    Emp_Id smallint NULL,
-    Unidad_Id int NULL,
+    Unidad_Nombre varchar(255) NULL,
+    Unidad_Tipo int NULL,
     Unidad_Default bit NULL,
     Unidad_Fec_Actualizacion datetime NULL,
-    Unidad_Nombre varchar(255) NULL,
-    Unidad_Tipo int NULL
+    Unidad_Simbolo varchar(255) NULL,
+    Emp_Id smallint NULL,
+    Unidad_Id int NULL
 )
 GO
 
 -- TSincronizacion.vb:1792
 CREATE TABLE Video_Programa_x_Sucursal (
+    Video_Fec_Actualizacion datetime NULL,
     Emp_Id smallint NULL,
     Programa_Id int NULL,
-    Suc_Id smallint NULL,
-    Video_Fec_Actualizacion datetime NULL
+    Suc_Id smallint NULL
+)
+GO
+
+-- TEnvioCorreo.vb:529
+CREATE TABLE EsquemaEmail_ParametroSQL (
+    Email_Parametro_ID varchar(100) NULL,
+    Email_Parametro_Query varchar(max) NULL
 )
 GO
 
@@ -2982,7 +3037,7 @@ BEGIN
     DECLARE @Z int
     IF NOT EXISTS (SELECT 1 FROM Caja_Cierre WHERE Emp_id = @Emp_id AND Suc_id = @Suc_id AND Caja_id = @Caja_id
                       AND Cierre_Estado = 'CLOSE' AND ISNULL(Cierre_Z_id, 0) = 0)
-        RAISERROR('No hay cierres de caja pendientes de cierre Z', 16, 1)
+        THROW 50000, 'No hay cierres de caja pendientes de cierre Z', 1;
     ELSE
     BEGIN
         SELECT @Z = ISNULL(MAX(Cierre_id), 0) + 1 FROM Caja_Cierre_Z WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id
