@@ -770,7 +770,8 @@ CREATE TABLE Boleta_Local_Fact_Enc (
     Factura_Nota varchar(200) NULL,
     Factura_Faltante varchar(200) NULL,
     Factura_Devolucion varchar(200) NULL,
-    Factura_Dif_Costo float NULL
+    Factura_Dif_Costo float NULL,
+    Nota_Gasto float NULL
 )
 GO
 -- Boleta_Local_Factura: first read at TBoletaExterior.3.vb.
@@ -825,7 +826,8 @@ CREATE TABLE Boleta_Local_Factura_Gasto (
     Detalle_Id int NULL,
     Moneda_id int NULL,
     Prov_Id int NULL,
-    Factura_tipo_id int NULL
+    Factura_tipo_id int NULL,
+    Nota_Total float NULL
 )
 GO
 -- Calculo_Detalle: first read at TBoletaExterior.2.vb.
