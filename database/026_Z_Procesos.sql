@@ -551,3 +551,27 @@ BEGIN
     GROUP BY M.Empresa, DATEPART(week, M.FechaMarca);
 END
 GO
+-- RH_Promedio50Semanas: the average pay of the employee over the 50 weeks (350 days) up to FechaHasta, from the
+-- incomes of the payrolls closed in that span (PL_SalarioHisto), as the pay of CantidadDias days at that daily
+-- average; in the foreign currency (MonedaExtranjera = 1) at TipoCambio. Resultado = 1 also returns it as a row.
+CREATE PROCEDURE dbo.RH_Promedio50Semanas @Empresa int, @Empleado int, @Monto money OUTPUT, @CantidadDias int, @FechaHasta datetime,
+    @Resultado bit = 0, @MonedaExtranjera varchar(1) = '0', @TipoCambio decimal(18,4) = 1 AS
+BEGIN
+    SET NOCOUNT ON;
+    DECLARE @Total money;
+    SELECT @Total = ISNULL(SUM(Monto), 0) FROM PL_SalarioHisto
+    WHERE empresa = @Empresa AND empleado = @Empleado AND Tipo = 'I' AND Hasta > DATEADD(day, -350, @FechaHasta) AND Hasta <= @FechaHasta;
+    SET @Monto = ROUND(@Total / 350 * @CantidadDias, 2);
+    IF @MonedaExtranjera = '1' AND @TipoCambio <> 0
+        SET @Monto = ROUND(@Monto / @TipoCambio, 2);
+    IF @Resultado = 1
+        SELECT @Monto AS Monto;
+END
+GO
+-- PL_GetSalario: the employee's salary of the type asked (SB base, SN net of the last payroll), as dbo.FPL_GetSalario.
+CREATE PROCEDURE dbo.PL_GetSalario @Empresa int, @Empleado int, @TipoSalario varchar(5), @Salarios money OUTPUT AS
+BEGIN
+    SET NOCOUNT ON;
+    SET @Salarios = dbo.FPL_GetSalario(@Empresa, @Empleado, @TipoSalario);
+END
+GO

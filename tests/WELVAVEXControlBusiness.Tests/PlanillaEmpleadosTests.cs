@@ -177,5 +177,22 @@ namespace WELVAVEX.ControlBusiness.Tests
             Assert.Equal(new[] { "Empresa organigrama", "Operaciones", "Bodega", "Despacho", "Turno A", "Turno B" }, vArbol.Select(n => n.Nombre));
             Assert.Equal(vArbol[3].ID, vArbol[5].PadreID);
         }
+
+        [Fact]
+        public void Promedio50SemanasYSalario_PromedianLosIngresosDeLasPlanillasYDanElSalarioBase()
+        {
+            int vEmpresa = Empresa + 8;
+            Escalar("Delete From PL_SalarioHisto Where empresa = @p0", vEmpresa);
+            Empleado(vEmpresa, 1, "A", 1);
+            Escalar("Update PL_Empleados Set SalarioBase = 700000 Where Empresa = @p0 And Empleado = 1", vEmpresa);
+            // Two payrolls inside the 50 weeks up to 2024-06-30; a deduction and a payroll of the year before don't count.
+            Escalar("Insert Into PL_SalarioHisto (empresa, empleado, TipoPlanilla, NumNomina, IngresoDeduccion, Tipo, Monto, Hasta) Values "
+                + "(@p0, 1, 1, 1, 1, 'I', 99999, '20230615'), (@p0, 1, 1, 2, 1, 'I', 200000, '20240115'), (@p0, 1, 1, 3, 1, 'I', 150000, '20240615'), (@p0, 1, 1, 3, 2, 'D', 50000, '20240615')", vEmpresa);
+            TPlanilla vPlanilla = new TPlanilla();
+
+            // 350000 over 350 days, for 7 days.
+            Assert.Equal(7000m, vPlanilla.ObtenerPromedio50Semanas(_Llave, vEmpresa, 1, 7, new DateTime(2024, 6, 30), false, 0, 1).MontoPromedio50Sem);
+            Assert.Equal(700000m, vPlanilla.Empleado_Consultar_Salario(_Llave, vEmpresa, 1, "SB"));
+        }
     }
 }
