@@ -3080,3 +3080,50 @@ CREATE TABLE Descuento_Venta_Proveedor (
     Articulo_Activo_Venta bit NULL
 )
 GO
+-- TYS_Aplicar_Repuestos (TTallerRepuesto.Aplicar, after the pending "PE" parts are saved): the pending parts
+-- of the repair become applied ("AP"); outside warranty they leave the stock of their branch warehouse
+-- (Articulo_x_Bodega); under warranty the repair is marked as such (Articulo_Garantia) and no stock moves.
+-- An applied part takes the article's current cost; it is not invoiced yet (no cash, invoice or movement: 0).
+CREATE PROCEDURE dbo.TYS_Aplicar_Repuestos @Emp_Id int, @Taller_Id int, @Reparacion_Id bigint, @EsGarantia bit, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF @EsGarantia = 0
+        UPDATE Articulo_x_Bodega SET AxB_Existencia = AxB_Existencia - (SELECT SUM(R.Repuesto_Cantidad) FROM Taller_Reparacion_Repuesto R
+                WHERE R.Emp_Id = @Emp_Id AND R.Taller_Id = @Taller_Id AND R.Reparacion_Id = @Reparacion_Id AND R.Repuesto_Estado = 'PE'
+                  AND R.Suc_Id = Articulo_x_Bodega.Suc_Id AND R.Bodega_Id = Articulo_x_Bodega.Bodega_Id AND R.Articulo_Id = Articulo_x_Bodega.Articulo_Id),
+            AxB_Fec_Actualizacion = GETDATE()
+        WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Taller_Reparacion_Repuesto R
+                WHERE R.Emp_Id = @Emp_Id AND R.Taller_Id = @Taller_Id AND R.Reparacion_Id = @Reparacion_Id AND R.Repuesto_Estado = 'PE'
+                  AND R.Suc_Id = Articulo_x_Bodega.Suc_Id AND R.Bodega_Id = Articulo_x_Bodega.Bodega_Id AND R.Articulo_Id = Articulo_x_Bodega.Articulo_Id);
+    UPDATE Taller_Reparacion_Repuesto SET Repuesto_Estado = 'AP', Repuesto_Fecha_Aplicado = GETDATE(), Repuesto_Fec_Actualizacion = GETDATE(), Usuario_Id = @Usuario_Id,
+        Repuesto_Costo = ISNULL((SELECT A.Articulo_Costo_Actual FROM Articulo A WHERE A.Emp_Id = @Emp_Id AND A.Articulo_Id = Taller_Reparacion_Repuesto.Articulo_Id), 0),
+        Repuesto_Descuento = ISNULL(Repuesto_Descuento, 0), Repuesto_Impuesto = ISNULL(Repuesto_Impuesto, 0), Repuesto_Servicio = ISNULL(Repuesto_Servicio, 0),
+        Repuesto_Precio = ISNULL(Repuesto_Precio, 0), Caja_Id = ISNULL(Caja_Id, 0), Factura_Id = ISNULL(Factura_Id, 0), Mov_Id = ISNULL(Mov_Id, 0)
+    WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id AND Repuesto_Estado = 'PE';
+    UPDATE Taller_Reparacion SET Reparacion_Repuesto_Aplicado = '1', Reparacion_Fecha_Aplicado = GETDATE(), Reparacion_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;
+    IF @EsGarantia = 1
+        UPDATE Taller_Reparacion SET Articulo_Garantia = 1 WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;
+END
+GO
+-- TYS_Desaplicar_Repuestos: reverses TYS_Aplicar_Repuestos: the applied parts of the repair go back to pending,
+-- outside warranty their quantities return to the stock of their warehouse, and the repair has no parts applied.
+CREATE PROCEDURE dbo.TYS_Desaplicar_Repuestos @Emp_Id int, @Taller_Id int, @Reparacion_Id bigint, @EsGarantia bit, @Usuario_Id int AS
+BEGIN
+    SET NOCOUNT ON;
+    IF @EsGarantia = 0
+        UPDATE Articulo_x_Bodega SET AxB_Existencia = AxB_Existencia + (SELECT SUM(R.Repuesto_Cantidad) FROM Taller_Reparacion_Repuesto R
+                WHERE R.Emp_Id = @Emp_Id AND R.Taller_Id = @Taller_Id AND R.Reparacion_Id = @Reparacion_Id AND R.Repuesto_Estado = 'AP'
+                  AND R.Suc_Id = Articulo_x_Bodega.Suc_Id AND R.Bodega_Id = Articulo_x_Bodega.Bodega_Id AND R.Articulo_Id = Articulo_x_Bodega.Articulo_Id),
+            AxB_Fec_Actualizacion = GETDATE()
+        WHERE Emp_Id = @Emp_Id AND EXISTS (SELECT 1 FROM Taller_Reparacion_Repuesto R
+                WHERE R.Emp_Id = @Emp_Id AND R.Taller_Id = @Taller_Id AND R.Reparacion_Id = @Reparacion_Id AND R.Repuesto_Estado = 'AP'
+                  AND R.Suc_Id = Articulo_x_Bodega.Suc_Id AND R.Bodega_Id = Articulo_x_Bodega.Bodega_Id AND R.Articulo_Id = Articulo_x_Bodega.Articulo_Id);
+    UPDATE Taller_Reparacion_Repuesto SET Repuesto_Estado = 'PE', Repuesto_Fec_Actualizacion = GETDATE(), Usuario_Id = @Usuario_Id
+    WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id AND Repuesto_Estado = 'AP';
+    UPDATE Taller_Reparacion SET Reparacion_Repuesto_Aplicado = '0', Reparacion_Fecha_Aplicado = NULL, Reparacion_Fec_Actualizacion = GETDATE()
+    WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;
+    IF @EsGarantia = 1
+        UPDATE Taller_Reparacion SET Articulo_Garantia = 0 WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;
+END
+GO

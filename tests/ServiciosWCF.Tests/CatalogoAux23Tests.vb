@@ -187,6 +187,40 @@ Public Class CatalogoAux23Tests
     End Sub
 
     <Fact>
+    Public Sub Aux3_RepuestosDeReparacion_AplicarSacaDeBodegaYDesaplicarDevuelve()
+        Dim llave = Token()
+        Dim reparacion = DateTime.Now.Ticks Mod 1000000000L
+        Dim articuloId = "R" & reparacion
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim ins As New TInsert(t.Conexion)
+        ins.Table = "Articulo_x_Bodega"
+        ins.Into("Emp_Id", New TValue(Emp))
+        ins.Into("Suc_Id", New TValue(1))
+        ins.Into("Bodega_Id", New TValue(2))
+        ins.Into("Articulo_Id", New TValue(articuloId))
+        ins.Into("AxB_Existencia", New TValue(10))
+        ins.Into("AxB_Comprometido", New TValue(0))
+        Assert.True(ins.Execute(), ins.MSG_Error)
+        t.Conexion.Close()
+        ' The grid of the repair's parts: one pending line of 3 units.
+        Dim detalle As New System.Data.DataSet
+        Dim tabla = detalle.Tables.Add()
+        tabla.Columns.Add("Estado")
+        tabla.Columns.Add("Repuesto")
+        tabla.Columns.Add("Cantidad", GetType(Long))
+        tabla.Rows.Add("PENDIENTE", articuloId, 3L)
+        Dim datos As New TRegTallerRepuesto With {.Emp_Id = Emp, .Taller_Id = 1, .Reparacion_Id = reparacion, .Suc_Id = 1, .Bodega_Id = 2, .Usuario_Id = 1, .Tecnico_Id = 1}
+
+        Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Aplicar(llave, datos, detalle, False))
+        Assert.Equal(7, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, articuloId))
+        Assert.Equal("AP", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, reparacion, 1).Estado)
+
+        Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Desaplicar(llave, datos, detalle, False))
+        Assert.Equal(10, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, articuloId))
+        Assert.Equal("PE", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, reparacion, 1).Estado)
+    End Sub
+
+    <Fact>
     Public Sub Aux3_AgenciasDeProveedor_IdaYVuelta()
         Dim llave = Token()
         Dim agencia As New TRegProveedorAgencia With {.Emp_Id = Emp, .Prov_Id = 1, .Nombre = "Agencia 7023", .Dias_reposicion = 4}
