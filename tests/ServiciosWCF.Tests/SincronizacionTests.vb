@@ -65,6 +65,43 @@ Public Class SincronizacionTests
         Assert.Equal("suc7.xml", CStr(New WCFSincronizar().Lista_Sincronizacion_Detalle(vConsulta).Rows(0)("Registros")))
     End Sub
 
+    ''' <summary>The currencies of company 15004: Colon unchanged since 2025-01-01, Dolar changed on 2025-07-01.</summary>
+    Private Shared Function SesionDeMonedas(ParamArray pColumnas() As String) As TRegSincroniza
+        Escalar("Delete From Moneda Where Emp_Id = 15004")
+        Escalar("Insert Into Moneda (Emp_Id, Moneda_Id, Moneda_Nombre, Moneda_Fec_Actualizacion) Values (15004, 1, 'Colon', '2025-01-01'), (15004, 2, 'Dolar', '2025-07-01')")
+        Dim vSesion As New TRegSincroniza With {.Emp_Id = 15004, .Suc_Id = 1, .Grupo = 1, .Fecha = New Date(2025, 6, 1), .Detalle = New DataSet}
+        Dim vTablas = vSesion.Detalle.Tables.Add("tablas")
+        For Each vColumna In pColumnas
+            vTablas.Columns.Add(vColumna)
+        Next
+        Return vSesion
+    End Function
+
+    <Fact>
+    Public Sub SesionDeSucursal_ListaLosRegistrosDeSusTablasCambiadosDesdeLaFecha()
+        Dim vSesion = SesionDeMonedas("Tabla_Nombre", "Tabla_Grupo", "Tabla_Columnas", "Tabla_Filtros", "Tabla_CampoFiltro_Fecha", "Tabla_Llaves")
+        vSesion.Detalle.Tables("tablas").Rows.Add("Moneda", 1, "Moneda_Id,Moneda_Nombre", "Emp_Id", "Moneda_Fec_Actualizacion", "Emp_Id,Moneda_Id")
+
+        Dim vRegistros = New WCFSincronizar().Consulta_Detalle_Sucursal(vSesion).Tables("Moneda")
+
+        Assert.Equal(2, vRegistros.Columns.Count)
+        Assert.Equal("Dolar", CStr(Assert.Single(vRegistros.Rows.Cast(Of DataRow)())("Moneda_Nombre")))
+    End Sub
+
+    <Fact>
+    Public Sub TransaccionesDeSucursal_SeListanEnLaEstructuraDeSuTabla()
+        Dim vSesion = SesionDeMonedas("Tabla_Nombre", "Tabla_Llaves")
+        vSesion.Detalle.Tables("tablas").Rows.Add("Moneda", "Emp_Id,Moneda_Id")
+
+        Dim vDatos = New WCFSincronizar().Consulta_Detalle_Transacciones(vSesion)
+
+        ' The structure and its record joined in that order by the same separator.
+        Dim vEstructura = CStr(vDatos.Tables("Estructura").Rows(0)("Cadena")).Split("¤"c)
+        Dim vRegistro = CStr(Assert.Single(vDatos.Tables("Moneda").Rows.Cast(Of DataRow)())("Cadena")).Split("¤"c)
+        Assert.Equal(vEstructura.Length, vRegistro.Length)
+        Assert.Equal("Dolar", vRegistro(Array.FindIndex(vEstructura, Function(c) c.ToLower = "moneda_nombre")))
+    End Sub
+
     <Fact>
     Public Sub ConteoDeCaja_SeSube_SoloConLlave()
         Escalar("Delete From Bitacora_Conteo_Tablas Where Emp_Id = 15002")
