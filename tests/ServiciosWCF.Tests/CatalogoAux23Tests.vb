@@ -186,38 +186,60 @@ Public Class CatalogoAux23Tests
         Assert.Equal(2, New WCFCatalogoAux3().ParametroTaller_List(llave, 1, tallerId).Bodega_Repuestos)
     End Sub
 
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlClient.SqlConnection(RegistroMaestro.Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlClient.SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>A repair of its own with 10 units of its own part in warehouse 2 of branch 1, and the grid of
+    ''' its parts: one pending line of 3 units.</summary>
+    Private Shared Function Reparacion(ByRef pDatos As TRegTallerRepuesto) As System.Data.DataSet
+        Dim vReparacion = DateTime.Now.Ticks Mod 1000000000L
+        Escalar("Insert Into Articulo_x_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 10, 0)", Emp, "R" & vReparacion)
+        Escalar("Insert Into Taller_Reparacion (Emp_Id, Taller_Id, Reparacion_Id, Articulo_Garantia) Values (@p0, 1, @p1, 0)", Emp, vReparacion)
+        pDatos = New TRegTallerRepuesto With {.Emp_Id = Emp, .Taller_Id = 1, .Reparacion_Id = vReparacion, .Suc_Id = 1, .Bodega_Id = 2, .Usuario_Id = 1, .Tecnico_Id = 1}
+        Dim vDetalle As New System.Data.DataSet
+        Dim vTabla = vDetalle.Tables.Add()
+        vTabla.Columns.Add("Estado")
+        vTabla.Columns.Add("Repuesto")
+        vTabla.Columns.Add("Cantidad", GetType(Long))
+        vTabla.Rows.Add("PENDIENTE", "R" & vReparacion, 3L)
+        Return vDetalle
+    End Function
+
     <Fact>
     Public Sub Aux3_RepuestosDeReparacion_AplicarSacaDeBodegaYDesaplicarDevuelve()
         Dim llave = Token()
-        Dim reparacion = DateTime.Now.Ticks Mod 1000000000L
-        Dim articuloId = "R" & reparacion
-        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
-        Dim ins As New TInsert(t.Conexion)
-        ins.Table = "Articulo_x_Bodega"
-        ins.Into("Emp_Id", New TValue(Emp))
-        ins.Into("Suc_Id", New TValue(1))
-        ins.Into("Bodega_Id", New TValue(2))
-        ins.Into("Articulo_Id", New TValue(articuloId))
-        ins.Into("AxB_Existencia", New TValue(10))
-        ins.Into("AxB_Comprometido", New TValue(0))
-        Assert.True(ins.Execute(), ins.MSG_Error)
-        t.Conexion.Close()
-        ' The grid of the repair's parts: one pending line of 3 units.
-        Dim detalle As New System.Data.DataSet
-        Dim tabla = detalle.Tables.Add()
-        tabla.Columns.Add("Estado")
-        tabla.Columns.Add("Repuesto")
-        tabla.Columns.Add("Cantidad", GetType(Long))
-        tabla.Rows.Add("PENDIENTE", articuloId, 3L)
-        Dim datos As New TRegTallerRepuesto With {.Emp_Id = Emp, .Taller_Id = 1, .Reparacion_Id = reparacion, .Suc_Id = 1, .Bodega_Id = 2, .Usuario_Id = 1, .Tecnico_Id = 1}
+        Dim datos As TRegTallerRepuesto = Nothing
+        Dim detalle = Reparacion(datos)
+        Dim articuloId = "R" & datos.Reparacion_Id
 
         Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Aplicar(llave, datos, detalle, False))
         Assert.Equal(7, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, articuloId))
-        Assert.Equal("AP", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, reparacion, 1).Estado)
+        Assert.Equal("AP", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, datos.Reparacion_Id, 1).Estado)
 
         Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Desaplicar(llave, datos, detalle, False))
         Assert.Equal(10, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, articuloId))
-        Assert.Equal("PE", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, reparacion, 1).Estado)
+        Assert.Equal("PE", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, datos.Reparacion_Id, 1).Estado)
+    End Sub
+
+    <Fact>
+    Public Sub Aux3_RepuestosEnGarantia_NoSalenDeBodegaYMarcanLaReparacion()
+        Dim llave = Token()
+        Dim datos As TRegTallerRepuesto = Nothing
+        Dim detalle = Reparacion(datos)
+
+        Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Aplicar(llave, datos, detalle, True))
+
+        Assert.Equal(10, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, "R" & datos.Reparacion_Id))
+        Assert.True(CBool(Escalar("Select Articulo_Garantia From Taller_Reparacion Where Emp_Id = @p0 And Reparacion_Id = @p1", Emp, datos.Reparacion_Id)))
+        Assert.Equal("AP", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, datos.Reparacion_Id, 1).Estado)
     End Sub
 
     <Fact>
