@@ -1280,6 +1280,7 @@ GO
 -- TFactura.11.vb:220
 CREATE TABLE Exp_Ubicacion (
     CC_Id int NULL,
+    Color_Id int NULL,
     Zona_Id int NULL,
     Ubicacion_Ecommerce bit NULL,
     Ubicacion_Ultimo_CI varchar(255) NULL,
