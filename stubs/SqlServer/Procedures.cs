@@ -202,7 +202,8 @@ static class BodyParser
             if (op != "=") value = [new Tok(K.Word, name), new Tok(K.Sym, " " + op + " "), new Tok(K.Sym, "("), .. value, new Tok(K.Sym, ")")];
             return new SetNode(name, value);
         }
-        if (tok.Is("return")) { i++; return new ReturnNode(Until(t, ref i, false)); }
+        // RETURN followed by the next statement returns no value
+        if (tok.Is("return")) { i++; var next = Peek(t, i); return new ReturnNode(next.Kind == K.Word && Starts.Contains(next.Text) && !next.Is("select") ? new() : Until(t, ref i, false)); }
         if (tok.IsAny("break", "continue")) { i++; return new JumpNode(tok.Is("break")); }
         if (tok.IsAny("raiserror", "throw")) { i++; return new RaiseNode(Until(t, ref i, false)); }
         return new SimpleNode(Until(t, ref i, false));
@@ -238,7 +239,7 @@ static class BodyParser
                 bool starts = tok.Text.ToLowerInvariant() switch
                 {
                     "select" => !prev.IsAny("union", "all", "except", "intersect") && !prev.IsSym("(") && !(first.Is("insert") && !values) && !first.IsAny("with", "create", "alter", "declare"),
-                    "insert" or "update" or "delete" => !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(","),
+                    "insert" or "update" or "delete" => (first.Is("set") || !prev.IsAny("on", "for", "after", "of")) && !prev.IsSym(","),
                     "exec" or "execute" => !first.Is("insert"),
                     "set" => Peek(t, i + 1).Text?.StartsWith('@') == true && !first.Is("update") || SetOption(Peek(t, i + 1).Text),
                     "with" => Peek(t, i + 1).Kind == K.Word && !Peek(t, i + 1).Text.StartsWith('@') && (Peek(t, i + 2).Is("as") || Peek(t, i + 2).IsSym("(")) && !prev.IsSym(")"),

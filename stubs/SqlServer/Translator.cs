@@ -185,7 +185,7 @@ static class Translator
         if (tok.Is("select"))
             return !prev.IsAny("union", "all", "except", "intersect", "as") && !prev.IsSym("(") && !first.IsAny("create", "alter", "with", "declare")
                 && !(first.Is("insert") && !current.Any(x => x.Is("values")));
-        if (tok.IsAny("insert", "update", "delete")) return !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(",");
+        if (tok.IsAny("insert", "update", "delete")) return (first.Is("set") || !prev.IsAny("on", "for", "after", "of")) && !prev.IsSym(",");
         if (tok.IsAny("exec", "execute")) return !first.Is("insert");
         if (tok.Is("set")) return SetOptions.Contains(next.Text ?? "");
         if (tok.Is("drop")) return !first.Is("alter");
