@@ -281,10 +281,10 @@ CREATE TABLE SubDocumento_Tipo_Consecutivo (
     SubDoc_Tipo_Destino varchar(255) NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NOT NULL PRIMARY KEY,
     SubDoc_Tipo_Es_Sucursal_FE bit NULL,
+    SubDoc_Tipo_Nombre varchar(200) NULL,
     SubDoc_Tipo_Consecutivo_Cliente_FE bit NULL,
     SubDoc_Codigo_Interfaz varchar(255) NULL,
-    SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL,
-    SubDoc_Tipo_Nombre varchar(255) NULL
+    SubDoc_Tipo_Consecutivo_Abreviatura varchar(255) NULL
 )
 GO
 CREATE TABLE Receptor (
