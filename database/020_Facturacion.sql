@@ -191,7 +191,7 @@ CREATE TABLE Aseguradora (
     Aseguradora_Descuento_Articulo bit NULL,
     Aseguradora_Descuento_Nota bit NULL,
     Aseguradora_Imprime_Copago bit NULL,
-    Aseguradora_Id int NULL,
+    Aseguradora_Id int IDENTITY(1,1) NOT NULL,
     Emp_Id smallint NULL
 )
 GO
@@ -199,7 +199,7 @@ GO
 -- TFacturaLinea.17.vb:38
 CREATE TABLE Aseguradora_Articulo (
     ArticuloAseg_Fec_Actualizacion datetime NULL,
-    Aseguradora_Articulo_Id int NULL,
+    Aseguradora_Articulo_Id int IDENTITY(1,1) NOT NULL,
     Aseguradora_Id int NULL,
     Aseguradora_Articulo_Descuento float NULL,
     Articulo_Id varchar(255) NULL
@@ -842,7 +842,7 @@ CREATE TABLE Convenio_Afiliado (
     Usuario_Id int NULL,
     Convenio_Afiliado_Fec_Actualizacion datetime NULL,
     Afiliado_Saldo float NULL,
-    Convenio_Afiliado_Id int NULL
+    Convenio_Afiliado_Id int IDENTITY(1,1) NOT NULL
 )
 GO
 
@@ -1669,7 +1669,7 @@ CREATE TABLE Laboratorio_Descuento_Venta (
     Laboratorio_Fec_Actualizacion datetime NULL,
     Laboratorio_Global bit NULL,
     Laboratorio_Monto float NULL,
-    Laboratorio_Descuento_Venta_Id int NULL,
+    Laboratorio_Descuento_Venta_Id int IDENTITY(1,1) NOT NULL,
     Laboratorio_Nombre varchar(255) NULL,
     Emp_id smallint NULL,
     Laboratorio_Fecha_Inicio datetime NULL,
@@ -1692,7 +1692,7 @@ GO
 -- TFacturaLinea.12.vb:23
 CREATE TABLE Laboratorio_Descuento_Venta_Articulo (
     Laboratorio_Fec_Actualizacion datetime NULL,
-    Laboratorio_Descuento_Venta_Articulo_Id int NULL,
+    Laboratorio_Descuento_Venta_Articulo_Id int IDENTITY(1,1) NOT NULL,
     Laboratorio_Porcentaje float NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Articulo_id varchar(255) NULL
@@ -1704,7 +1704,7 @@ CREATE TABLE Laboratorio_Descuento_Venta_Cadena (
     Cadena_Id int NULL,
     Laboratorio_Fec_Actualizacion datetime NULL,
     Aseguradora_Id int NULL,
-    Laboratorio_Descuento_Venta_Cadena_Id int NULL,
+    Laboratorio_Descuento_Venta_Cadena_Id int IDENTITY(1,1) NOT NULL,
     Laboratorio_Descuento_Venta_Id int NULL,
     Cliente_Id int NULL
 )
@@ -1725,7 +1725,7 @@ CREATE TABLE Marca_Comercial (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Articulo_Activo_Venta bit NULL,
-    Marca_Comercial_Id int NULL,
+    Marca_Comercial_Id int IDENTITY(1,1) NOT NULL,
     Promocion_Cupon_Id int NULL
 )
 GO
@@ -2013,7 +2013,7 @@ GO
 -- TFacturaLinea.16.vb:227
 CREATE TABLE PV_Alerta_Articulo (
     PV_Alerta_Articulo_Fec_Actualizacion datetime NULL,
-    PV_Alerta_Articulo_Id int NULL,
+    PV_Alerta_Articulo_Id int IDENTITY(1,1) NOT NULL,
     Emp_Id int NULL,
     PV_Alerta_Fec_Actualizacion datetime NULL,
     PV_Alerta_Id int NULL,
@@ -2024,7 +2024,7 @@ GO
 -- TFacturaLinea.16.vb:225
 CREATE TABLE PV_Alerta_Sucursal (
     PV_Alerta_Sucursal_Fec_Actualizacion datetime NULL,
-    PV_Alerta_Sucursal_Id int NULL,
+    PV_Alerta_Sucursal_Id int IDENTITY(1,1) NOT NULL,
     PV_Alerta_Fec_Actualizacion datetime NULL,
     PV_Alerta_Id int NULL,
     Sucursal_Id int NULL
@@ -2380,7 +2380,7 @@ GO
 CREATE TABLE PV_Tipo_Alerta (
     PV_Tipo_Alerta_Activa bit NULL,
     PV_Tipo_Alerta_Fec_Actualizacion datetime NULL,
-    PV_Tipo_Alerta_Id int NULL,
+    PV_Tipo_Alerta_Id int IDENTITY(1,1) NOT NULL,
     Emp_Id smallint NULL,
     PV_Tipo_Alerta_Prioridad varchar(255) NULL,
     PV_Tipo_Alerta_Nombre varchar(255) NULL

@@ -1616,7 +1616,7 @@ CREATE TABLE Inv_Empaque (
     Suc_Id_Destino int NULL,
     Empaque_Ciclos int NULL,
     Empaque_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- Inv_Entrada_Diferencia: first read at TBoletaExterior.3.vb.

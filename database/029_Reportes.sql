@@ -50,7 +50,7 @@ CREATE TABLE Aseguradora_Poliza_Afiliado (
     Afiliado_Identificacion varchar(200) NULL,
     Usuario_Id int NULL,
     AfiliadoPol_Fec_Actualizacion datetime NULL,
-    Aseguradora_Poliza_Afiliado_Id int NULL
+    Aseguradora_Poliza_Afiliado_Id int IDENTITY(1,1) NOT NULL
 )
 GO
 -- Cliente_Frecuente_Sorteo (TRepFact_CF_Acciones_Otorgadas.Designer.vb:23).
@@ -451,7 +451,9 @@ CREATE TABLE SubCategoria4_Articulo (
     SubCategoria2_Id int NULL,
     SubCategoria3_Id int NULL,
     SubCategoria4_Id int NULL,
-    Consecutivo int NULL
+    Consecutivo int NULL,
+    Usuario_Id int NULL,
+    SubCategoria4_Fec_Actualizacion datetime NULL
 )
 GO
 -- Taller_Cliente (TRepTallerInventario.vb:39).
