@@ -2896,7 +2896,7 @@ BEGIN
     DECLARE @Mes int = MONTH(@Hasta)
     DELETE FROM COMI_Comision_Pago WHERE Emp_Id = @Emp_Id AND Comision_Id = @Comision_Id AND ComPago_Ano = @Ano AND ComPago_Mes = @Mes
     INSERT INTO COMI_Comision_Pago (Emp_Id, Comision_Id, Suc_Id, Vendedor_Id, ComPago_Vend_Principal, ComPago_Monto_Vendido_Tot, ComPago_Porc_Sucursal, ComPago_Monto_Vendido, ComPago_Monto_Comisionable, ComPago_Porc_Comision, ComPago_Monto_Comision, Usuario_Id, ComPago_Fecha_Crea, ComPago_Ano, ComPago_Mes)
-    SELECT V.Emp_id, V.Comision_id, V.Suc_id, V.Vendedor_Id, 1, T.Total, S.Porcentaje, ISNULL(F.Vendido, 0),
+    SELECT V.Emp_id, V.Comision_id, V.Suc_id, V.Vendedor_Id, 'S', T.Total, S.Porcentaje, ISNULL(F.Vendido, 0),
         CASE WHEN T.Total >= ISNULL(S.Comision_Rango_Minimo, 0) AND (ISNULL(S.Comision_Rango_Maximo, 0) = 0 OR T.Total <= S.Comision_Rango_Maximo)
             THEN ISNULL(F.Vendido, 0) ELSE 0 END,
         ISNULL(V.Porcentaje_Contado, 0),

@@ -161,4 +161,34 @@ Public Class CatalogoProcedimientosTests
         Assert.Equal(5, CInt(ds.Tables("Encabezado").Rows.Cast(Of DataRow).Single()("Cliente_Id")))
         Assert.Equal("A7911", CStr(ds.Tables("Detalle").Rows.Cast(Of DataRow).Single()("Articulo_Id")))
     End Sub
+
+    <Fact>
+    Public Sub Comisiones_DelMesPorVendedor()
+        Filas(7912, "COMI_Comision_X_Sucursal", {"Comision_Id", 1, "Suc_Id", 1, "Porcentaje", 100.0, "Comision_Rango_Minimo", 0.0, "Comision_Rango_Maximo", 0.0})
+        Filas(7912, "COMI_Comision_X_Vendedor", {"Comision_Id", 1, "Suc_Id", 1, "Vendedor_Id", 5, "Porcentaje_Contado", 10.0})
+        Filas(7912, "Factura_Encabezado", {"TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", 1, "Factura_Fecha", #1/10/2026#, "Vendedor_Id", 5, "Factura_Total", 1000.0},
+              {"TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", 2, "Factura_Fecha", #1/20/2026#, "Vendedor_Id", 6, "Factura_Total", 500.0},
+              {"TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", 3, "Factura_Fecha", #2/5/2026#, "Vendedor_Id", 5, "Factura_Total", 700.0})
+        Assert.Equal("", New WELVAVEX.ControlBussness.TCatalogo().COMI_Comision_Calcular(Token(), 7912, 1, #1/1/2026#, #1/31/2026#, 1))
+        Dim pago = Leer("COMI_Comision_Pago", 7912).Rows.Cast(Of DataRow).Single()
+        Assert.Equal(5, CInt(pago("Vendedor_Id")))
+        Assert.Equal(1500.0, CDbl(pago("ComPago_Monto_Vendido_Tot")))
+        Assert.Equal(1000.0, CDbl(pago("ComPago_Monto_Vendido")))
+        Assert.Equal(100.0, CDbl(pago("ComPago_Monto_Comision")))
+        Assert.Equal(1, CInt(pago("ComPago_Mes")))
+    End Sub
+
+    <Fact>
+    Public Sub SorteoDelClienteFrecuente_DaUnaAccionPorCadaValorDePuntos()
+        Filas(7913, "Cliente_Frecuente_Sorteo", {"CF_Id", 1, "Sorteo_Id", 1, "Sorteo_Nombre", "Sorteo 7913", "Sorteo_Valor_Accion", 100, "Sorteo_Inicializa_Puntos", True})
+        Filas(7913, "Cliente_Frecuente_Tarjeta", {"CF_Id", 1, "CF_Tarjeta_Id", "T1", "CF_Tarjeta_Punto_Gl_Ganado", 350, "CF_Tarjeta_Punto_Gl_Canjeado", 0},
+              {"CF_Id", 1, "CF_Tarjeta_Id", "T2", "CF_Tarjeta_Punto_Gl_Ganado", 50, "CF_Tarjeta_Punto_Gl_Canjeado", 0})
+        Filas(7913, "Cliente_Frecuente_Sorteo_Detalle")
+        Assert.Equal("", New WCFCatalogoAux3().Cliente_Frecuente_Asignar_Acciones(Token(), 7913, 1, 1))
+        Dim acciones = Leer("Cliente_Frecuente_Sorteo_Detalle", 7913).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("T1", CStr(acciones("CF_Tarjeta_Id")))
+        Assert.Equal(3, CInt(acciones("Detalle_Accion")))
+        ' The draw resets points: the 300 points the actions used are redeemed.
+        Assert.Equal(300L, CLng(Leer("Cliente_Frecuente_Tarjeta", 7913).Select("CF_Tarjeta_Id = 'T1'").Single()("CF_Tarjeta_Punto_Gl_Canjeado")))
+    End Sub
 End Class
