@@ -55,6 +55,21 @@ Public Class ArticuloTests
     End Function
 
     <Fact>
+    Public Sub ArticuloHijo_QuedaEnLasSucursalesYBodegasDelPadre()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vPadre = "P" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim vHijo = "H" & vPadre.Substring(1)
+        Assert.True(Articulo_Nuevo(vEmpresa, vPadre, "Caja de 12").Insert())
+        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1) Values (@p0, 3, @p1, 1200)", vEmpresa, vPadre)
+        Escalar("Insert Into Articulo_x_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia) Values (@p0, 3, 4, @p1, 10)", vEmpresa, vPadre)
+        Dim vArticulo = Articulo_Nuevo(vEmpresa, vHijo, "Unidad")
+        vArticulo.Col.Codigo_Padre = vPadre
+        Assert.True(vArticulo.InsertarHijo(), vArticulo.MSG_Error)
+        Assert.Equal(1200.0, CDbl(Escalar("Select AxS_Precio1 From Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 3 And Articulo_Id = @p1", vEmpresa, vHijo)))
+        Assert.Equal(0.0, CDbl(Escalar("Select AxB_Existencia From Articulo_x_Bodega Where Emp_Id = @p0 And Suc_Id = 3 And Bodega_Id = 4 And Articulo_Id = @p1", vEmpresa, vHijo)))
+    End Sub
+
+    <Fact>
     Public Sub Alta_ConsultaPorEquivalente_YCambio()
         Dim vEmpresa = Empresa_Nueva()
         Dim vCodigo = "A" & Guid.NewGuid().ToString("N").Substring(0, 12)
