@@ -244,7 +244,7 @@ static class BodyParser
                 var prev = list.LastOrDefault(x => x.Kind != K.Space);
                 bool starts = tok.Text.ToLowerInvariant() switch
                 {
-                    "select" => !prev.IsAny("union", "all", "except", "intersect") && !prev.IsSym("(") && !(first.Is("insert") && !values) && !first.IsAny("with", "create", "alter", "declare"),
+                    "select" => !prev.IsAny("union", "all", "except", "intersect") && !prev.IsSym("(") && !(first.Is("insert") && !values && !list.Any(x => x.Is("select"))) && !first.IsAny("with", "create", "alter", "declare"),
                     "insert" or "update" or "delete" => first.Is("set") || !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(","),
                     "exec" or "execute" => !first.Is("insert"),
                     "set" => Peek(t, i + 1).Text?.StartsWith('@') == true && !first.Is("update") || SetOption(Peek(t, i + 1).Text),

@@ -184,7 +184,7 @@ static class Translator
         var prev = current[last];
         if (tok.Is("select"))
             return !prev.IsAny("union", "all", "except", "intersect", "as") && !prev.IsSym("(") && !first.IsAny("create", "alter", "with", "declare")
-                && !(first.Is("insert") && !current.Any(x => x.Is("values")));
+                && !(first.Is("insert") && !current.Any(x => x.IsAny("values", "select")));
         if (tok.IsAny("insert", "update", "delete")) return first.Is("set") || !prev.IsAny("on", "for", "after", "of") && !prev.IsSym(",");
         if (tok.IsAny("exec", "execute")) return !first.Is("insert");
         if (tok.Is("set")) return SetOptions.Contains(next.Text ?? "");

@@ -299,6 +299,8 @@ namespace SqlServerStub.Tests
                 Assert.Equal(1, Select(connection, "DECLARE @s varchar(200) = 'SELECT COUNT(*) AS N FROM Stub_' + 'Copia WHERE Nombre = @n'\r\n" +
                     "EXEC sp_executesql @s, N'@n varchar(10)', @n = 'c'").Rows[0]["N"]);
                 Assert.Equal("c", Select(connection, "EXEC ('SELECT Nombre FROM Stub_Copia')").Rows[0][0]);
+                Run(connection, "CREATE PROCEDURE dbo.Stub_Copiar AS\r\nINSERT INTO Stub_Copia (Nombre) SELECT Nombre FROM Stub_Func WHERE Id = 2\r\nSELECT COUNT(*) AS N FROM Stub_Copia\r\nGO");
+                Assert.Equal(2, Select(connection, "EXEC dbo.Stub_Copiar").Rows[0]["N"]);
             }
         }
 }
