@@ -36,3 +36,4 @@ CREATE TABLE Bitacora_Conteo_Tablas (
     Bitacora_Conteo_Tablas_Fec_Actualizacion datetime NULL
 )
 GO
+

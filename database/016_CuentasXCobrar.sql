@@ -210,8 +210,6 @@ GO
 CREATE TABLE cxc_Clientes (
     Empresa int NULL,
     ID int NULL,
-    -- The customer number (the CXC_SigContador_LDCOM counter); the code compares it with numeric ids
-    -- (TCXCNotas.Obtener_Cliente_CXC, TCXCCliente.vb:224).
     Numero bigint NULL,
     Saldo_Acreedor float NULL,
     Fecha_UltPago datetime NULL,
@@ -263,7 +261,6 @@ CREATE TABLE cxc_Clientes (
 )
 GO
 CREATE TABLE CxC_Facturas (
-    -- Late fee calculated on the document and the part of it paid (TCXCRecibo.ListFacturas, CXC_Mora_Pago).
     Mora_Calculada float NOT NULL DEFAULT 0,
     Mora_Pagada float NOT NULL DEFAULT 0,
     Saldo float NULL,
@@ -451,7 +448,19 @@ CREATE TABLE Monedas (
     Codigo varchar(255) NULL
 )
 GO
+-- Counters and functions (issue 33)
+-- The next number of a chain's counter in cxc_Contadores (Empresa holds the chain), whose Value is the next
+-- number to give, as TCXCCliente.Obtener_Siguiente_Id / Actualizar_Siguiente_Id keep it.
+CREATE PROCEDURE dbo.CXC_SigContador_LDCOM @Cadena_Id int, @Nombre varchar(255) AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE cxc_Contadores SET Value = Value + 1, Fecha_Actualizacion = GETDATE() WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+    IF @@ROWCOUNT = 0
+        INSERT INTO cxc_Contadores (Empresa, Nombre, Value, Fecha_Actualizacion) VALUES (@Cadena_Id, @Nombre, 2, GETDATE())
+    SELECT Value - 1 AS Valor FROM cxc_Contadores WHERE Empresa = @Cadena_Id AND Nombre = @Nombre
+END
 
+GO
 -- Tables the code of this part (and its 015 facade methods) reads or writes.
 -- TCXCRecibo.5.vb:114
 CREATE TABLE Autorizador_Servicio (
@@ -506,7 +515,7 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
-    AxC_Terminal int NULL
+    AxC_Terminal varchar(255) NULL
 )
 GO
 
@@ -551,7 +560,18 @@ CREATE TABLE Inv_Guia_Cliente_Encabezado (
     Guia_Estado varchar(255) NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Guia_Id int NULL
+    Guia_Id int NULL,
+    Detalle_Guia_Cliente bigint NULL,
+    Detalle_Id int NULL,
+    Detalle_Bulto_General float NULL,
+    Detalle_Bulto_Fragil float NULL,
+    Camion_Id int NULL,
+    Chofer_Id int NULL,
+    Guia_Fecha_Salida datetime NULL,
+    Guia_Fecha_Ingreso datetime NULL,
+    Guia_Observacion varchar(200) NULL,
+    Guia_Fecha_DesAplica datetime NULL,
+    Guia_Usuario_DesAplica int NULL
 )
 GO
 

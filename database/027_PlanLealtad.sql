@@ -10,41 +10,15 @@ CREATE TABLE Monedero_Tarjeta_X_Laboratorio (
     PRIMARY KEY (Emp_Id, MonederoTarj_Id, Laboratorio_Id)
 )
 GO
-
--- Tables the code of this part (and its 015 facade methods) reads or writes.
--- TLealtad.vb:405 (first seen in 015)
-CREATE TABLE Exp_Orden_Pago_Par (
-    Pago_Id int NULL,
-    Pago_Fecha datetime NULL,
-    Pago_Numero varchar(255) NULL,
-    Pago_Descripcion varchar(255) NULL,
-    Pago_Aprovacion varchar(255) NULL,
-    Moneda_Id int NULL,
-    MonederoTarj_Id varchar(255) NULL,
-    Tarjeta_id int NULL,
-    Pago_Total_Moneda decimal(18,4) NULL,
-    Pago_Total_Tipo_Cambio decimal(18,4) NULL,
-    Pago_Orden_Id_Interfaz varchar(255) NULL,
-    Emp_Id smallint NULL,
-    CC_Id int NULL,
-    Suc_Id smallint NULL,
-    Orden_Id int NULL,
-    Tipo_Id int NULL,
-    Pago_Total float NULL
+-- Counters and functions (issue 33)
+-- The template rows of a mail type (TGeneral.HTML_Correo_*).
+CREATE FUNCTION dbo.ufn_EsquemaEmail(@Email_Tipo int) RETURNS TABLE AS RETURN (
+    SELECT Email_Seccion, Email_Posicion, CAST(Email_Html AS varchar(max)) AS Email_Html,
+           CAST(Email_Etiquetas AS varchar(500)) AS Email_Etiquetas, Email_Cambiar_Posicion
+    FROM EsquemaEmail WHERE Email_Tipo = @Email_Tipo
 )
 GO
 
--- TNivel4_PL.vb:100 (first seen in 011)
-CREATE TABLE Nivel4 (
-    Emp_id int NULL,
-    Nivel1_id int NULL,
-    Nivel2_id int NULL,
-    Nivel3_id int NULL,
-    Nivel4_id int NULL,
-    Nivel4_Nombre varchar(255) NULL,
-    Nivel4_Fec_Actualizacion datetime NULL
-)
-GO
 
 -- TSocioFrecuenteFavoritos.vb:119
 CREATE TABLE Socio_Frecuente_Favorito (
