@@ -6,14 +6,14 @@ CREATE TABLE Inv_Ajuste_Costo_Encabezado (
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Ajuste_Id bigint NOT NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Ajuste_Tipo int NULL,
     Ajuste_Comentario varchar(500) NULL,
     Ajuste_Estado varchar(10) NULL,
     Ajuste_Usuario_Crea int NULL,
-    Ajuste_Fecha_Crea datetime NULL,
+    Ajuste_Fecha_Crea datetime NULL DEFAULT GETDATE(),
     Ajuste_Usuario_Aplica int NULL,
-    Ajuste_Fecha_Aplica datetime NULL,
+    Ajuste_Fecha_Aplica datetime NULL DEFAULT GETDATE(),
     Ajuste_Costo_Actual float NULL,
     Ajuste_Costo_Nuevo float NULL,
     Ajuste_Costo_Diferencia float NULL,
@@ -401,6 +401,8 @@ CREATE TABLE Bodega (
     Bodega_Existencia_Disponible bit NULL,
     Bodega_Conversion_Automatica_Hijos_Padres bit NULL,
     Bodega_Fec_Actualizacion datetime NULL,
+    Prov_Id int NULL,
+    Prov_Nombre varchar(200) NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id)
 )
 GO

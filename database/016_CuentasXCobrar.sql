@@ -524,8 +524,8 @@ CREATE TABLE Autorizador_X_Tarjeta (
     AxT_Orden int NULL,
     AxT_Retension decimal(18,4) NULL,
     AxT_Comision decimal(18,4) NULL,
-    AxT_RetencionIV float NULL,
-    AxT_IVAComision float NULL,
+    AxT_RetencionIV varchar(255) NULL,
+    AxT_IVAComision varchar(255) NULL,
     AxT_Fec_Actualizacion datetime NULL,
     Consecutivo int NULL,
     Emp_Id smallint NULL,
@@ -537,9 +537,9 @@ GO
 -- 8.CUENTAS_POR_COBRAR.vb:205 (first seen in 025)
 CREATE TABLE Inv_Guia_Cliente_Encabezado (
     Cliente_Id bigint NULL,
-    Cliente_Nombre varchar(255) NULL,
-    Cliente_Direccion varchar(255) NULL,
-    Cliente_Telefono varchar(255) NULL,
+    Cliente_Nombre varchar(200) NULL,
+    Cliente_Direccion varchar(200) NULL,
+    Cliente_Telefono varchar(200) NULL,
     Cliente_Ruta int NULL,
     Guia_Total_Cobro float NULL,
     Guia_Total_NoCobro float NULL,

@@ -832,13 +832,13 @@ GO
 
 -- TFactura3.vb:227
 CREATE TABLE Convenio_Afiliado (
-    Afiliado_Activo bit NULL,
+    Afiliado_Activo int NULL,
     Convenio_Id int NULL,
-    Afiliado_Nombre varchar(255) NULL,
+    Afiliado_Nombre varchar(200) NULL,
     Afiliado_Identificacion varchar(255) NULL,
     Parentesco_Id int NULL,
     Afiliado_Monto_Maximo float NULL,
-    Afiliado_Numero_Carne varchar(255) NULL,
+    Afiliado_Numero_Carne varchar(200) NULL,
     Usuario_Id int NULL,
     Convenio_Afiliado_Fec_Actualizacion datetime NULL,
     Afiliado_Saldo float NULL,
@@ -860,6 +860,11 @@ GO
 
 
 
+
+
+
+
+
 -- TFacturaLinea.12.vb:167
 CREATE TABLE Descuento_Venta_Marca_Comercial (
     Descuento_Fec_Actualizacion datetime NULL,
@@ -869,6 +874,7 @@ CREATE TABLE Descuento_Venta_Marca_Comercial (
     Descuento_Id int NULL
 )
 GO
+
 
 
 
@@ -886,6 +892,7 @@ CREATE TABLE Descuento_Venta_Tarjetas (
     Prov_Id int NULL
 )
 GO
+
 
 
 
@@ -1182,7 +1189,7 @@ CREATE TABLE Exp_Suborden_Detalle (
     Suc_Id smallint NULL,
     Articulo_Id varchar(255) NULL,
     Detalle_Pedido varchar(255) NULL,
-    Detalle_Facturar bit NULL,
+    Detalle_Facturar decimal(18,4) NULL,
     Detalle_Precio_Unit float NULL,
     Detalle_Precio_Original float NULL,
     PV_Alerta_Id int NULL,
@@ -1331,7 +1338,7 @@ CREATE TABLE Factura_Detalle_Cupon (
     Articulo_Id varchar(255) NULL,
     Promocion_Cupon_Id int NULL,
     Promocion_Nombre varchar(255) NULL,
-    Promocion_Cupon_Tipo varchar(255) NULL,
+    Promocion_Cupon_Tipo int NULL,
     Promocion_Cupon_Descuento float NULL,
     Promocion_Cupon_Porcentaje float NULL,
     Promocion_Cupon_Monto float NULL,
@@ -1435,7 +1442,7 @@ CREATE TABLE Factura_Detalle_Promocion_Patrocinador_Cupon (
     Promocion_Patrocinador_Cupon_Id int NULL,
     Promocion_Patrocinador_Cupon_Tipo varchar(255) NULL,
     Promocion_Patrocinador_Cupon_Monto float NULL,
-    Usuario_Id_Creacion varchar(255) NULL,
+    Usuario_Id_Creacion int NULL,
     Promocion_Patrocinador_Cupon_Fecha_Creacion datetime NULL,
     Suc_Id_Redencion int NULL,
     Usuario_Id_Actualizacion int NULL,
@@ -2061,6 +2068,7 @@ CREATE TABLE PV_Bonificacion_Detalle (
     BD_Fec_Actualizacion datetime NULL
 )
 GO
+
 
 
 
@@ -2941,7 +2949,7 @@ GO
 -- TPreventa.10.vb:24 (first seen in 025)
 CREATE TABLE Unidad (
     Unidad_Nombre varchar(255) NULL,
-    Unidad_Tipo varchar(255) NULL,
+    Unidad_Tipo int NULL,
     Unidad_Default bit NULL,
     Unidad_Fec_Actualizacion datetime NULL,
     Unidad_Simbolo varchar(255) NULL,
