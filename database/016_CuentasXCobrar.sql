@@ -515,7 +515,7 @@ CREATE TABLE Autorizador_Servicio_x_Cadena (
     Emp_Id smallint NULL,
     Autorizador_Id int NULL,
     Cadena_Id int NULL,
-    AxC_Terminal varchar(255) NULL
+    AxC_Terminal int NULL
 )
 GO
 

@@ -131,4 +131,19 @@ Public Class FacturaInsertTests
         Assert.Equal(5, CInt(vZ("Cierre_Tiquete_Inicial")))
         Assert.Equal(1, CInt(Escalar("Select Cierre_Z_id From Caja_Cierre Where Emp_id = 23501 And Cierre_id = 7")))
     End Sub
+
+    ' Redo an invoice: the sale, its lines and payments take the new number under the given closing.
+    <Fact>
+    Public Sub FacturaReHacer_RenumeraLaVentaConSusLineasYPagos()
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = 23502")
+        Next
+        Dim vRespuesta = New WCFFacturacion().Factura_Insert(Token(), Venta(23502, 5L, 1))
+        Assert.True(vRespuesta = "", vRespuesta)
+
+        Assert.Equal("", New WCFInventario().Factura_ReHacer(Token(), 23502, 1, 1, 2, 5L, 9L, 3, 4, 1))
+        Assert.Equal("9|4", CStr(Escalar("Select Cast(Factura_Id As varchar(5)) + '|' + Cast(Cierre_id As varchar(5)) From Ticket_Encabezado Where Emp_Id = 23502")))
+        Assert.Equal(9L, CLng(Escalar("Select Factura_Id From Ticket_Detalle Where Emp_Id = 23502")))
+        Assert.Equal(9L, CLng(Escalar("Select Ticket_Id From Ticket_Forma_Pago Where Emp_Id = 23502")))
+    End Sub
 End Class
