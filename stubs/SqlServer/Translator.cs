@@ -237,6 +237,7 @@ static class Translator
                     t[part] = Raw("'" + (DateParts.TryGetValue(t[part].Text, out var name) ? name : t[part].Text.ToLowerInvariant()) + "'");
             }
             else if (tok.Is("as") && n > 0 && t[n].Kind == K.Str) t[n] = Identifier(t[n].Text.Trim('\'').Replace("''", "'"));
+            else if (tok.Is("format") && n > 0 && t[n].IsSym("(")) t[i] = Raw("sql_format");
             else if (tok.Is("apply") && Prev(t, i) >= 0 && t[Prev(t, i)].IsAny("cross", "outer"))
             {
                 int p = Prev(t, i);
@@ -252,6 +253,17 @@ static class Translator
                     t.Insert(alias > 0 ? alias + 1 : t.Count, Raw(" ON TRUE"));
                 }
             }
+        }
+        StringAliases(t);
+        ForXmlPath(t);
+        // ISNULL('a', 'b'): two literals are of unknown type to PostgreSQL, the first is text as in SQL Server
+        for (int i = 0; i < t.Count; i++)
+        {
+            if (!t[i].Is("sql_isnull") && !t[i].IsSym("sql_isnull")) continue;
+            int open = Next(t, i), close = Close(t, open);
+            var a = Arguments(t, open, close);
+            if (a.Count == 2 && a.All(x => Next(t, x.From - 1) is int f && f < x.To && t[f].Kind == K.Str && Next(t, f) == x.To))
+                t[Next(t, a[0].From - 1)] = Raw("CAST(" + t[Next(t, a[0].From - 1)].Text + " AS text)");
         }
         // CONVERT and CAST, innermost first; COUNT gives int as in SQL Server
         for (int i = t.Count - 1; i >= 0; i--)
@@ -307,6 +319,7 @@ static class Translator
         }
         int firstWord = Next(t, -1);
         if (firstWord >= 0 && t[firstWord].Is("delete")) DeleteFrom(t, firstWord);
+        if (firstWord >= 0 && t[firstWord].Is("update")) UpdateFrom(t, firstWord);
         if (firstWord >= 0 && t[firstWord].Is("insert") && !NextTok(t, firstWord).Is("into")) t.Insert(firstWord + 1, Raw(" INTO"));
         if (firstWord >= 0 && t[firstWord].Is("delete") && !NextTok(t, firstWord).Is("from")) t.Insert(firstWord + 1, Raw(" FROM"));
         if (firstWord >= 0 && t[firstWord].IsAny("create", "alter")) Ddl(t);
@@ -336,6 +349,106 @@ static class Translator
         string rest = Text(t, from + 1);
         t.RemoveRange(delete, t.Count - delete);
         t.Add(Raw($"DELETE FROM {table} WHERE ctid IN (SELECT {target}.ctid FROM {rest})"));
+    }
+
+    // UPDATE X SET X.c = ... FROM T X JOIN ...: PostgreSQL's target is a table of its own, joined to X by row (ctid)
+    static void UpdateFrom(List<Tok> t, int update)
+    {
+        int target = Next(t, update), set = Next(t, target);
+        if (target < 0 || set < 0 || !t[set].Is("set")) return;
+        int from = -1;
+        for (int i = set, depth = 0; i < t.Count && from < 0; i++)
+        {
+            if (t[i].IsSym("(")) depth++;
+            else if (t[i].IsSym(")")) depth--;
+            else if (depth == 0 && t[i].Is("from")) from = i;
+        }
+        if (from < 0) return;
+        string name = t[target].Text, table = null;
+        for (int i = from + 1; i < t.Count; i++)
+        {
+            if (!(t[i].Kind is K.Word or K.Quoted) || !string.Equals(t[i].Text, name, StringComparison.OrdinalIgnoreCase)) continue;
+            int p = Prev(t, i);
+            if (p >= 0 && t[p].Is("as")) p = Prev(t, p);
+            if (p >= 0 && t[p].IsAny("from", "join") || p >= 0 && t[p].IsSym(",")) { table = name; break; }
+            if (p >= 0 && t[p].Kind is K.Word or K.Quoted && !t[p].IsAny("on", "and", "or", "where", "set")) { table = t[p].Text; break; }
+        }
+        if (table == null) return;
+        // SET X.c = ...: PostgreSQL names the column alone
+        for (int i = from - 1; i > set; i--)
+            if (t[i].IsSym(".") && NextTok(t, i).Kind is K.Word or K.Quoted && Prev(t, i) is int q && q > set && string.Equals(t[q].Text, name, StringComparison.OrdinalIgnoreCase)
+                && (t[Prev(t, q)].Is("set") || t[Prev(t, q)].IsSym(",")) && NextTok(t, Next(t, i)).IsSym("="))
+                Remove(t, q, i);
+        from = t.FindIndex(set, x => x.Is("from"));
+        int where = -1;
+        for (int i = from, depth = 0; i < t.Count; i++)
+        {
+            if (t[i].IsSym("(")) depth++;
+            else if (t[i].IsSym(")")) depth--;
+            else if (depth == 0 && t[i].Is("where")) { where = i; break; }
+        }
+        string match = $"sql_target.ctid = {name}.ctid";
+        if (where < 0) t.Add(Raw(" WHERE " + match));
+        else t.Insert(Next(t, where), Raw(match + " AND "));
+        t[target] = Raw(table + " AS sql_target");
+    }
+
+    // SELECT a 'Name': a string after an item of a select list is its alias, as 'AS Name' is
+    static void StringAliases(List<Tok> t)
+    {
+        var inList = new Stack<bool>();
+        bool list = false;
+        for (int i = 0; i < t.Count; i++)
+        {
+            if (t[i].IsSym("(")) { inList.Push(list); list = false; }
+            else if (t[i].IsSym(")")) list = inList.Count > 0 && inList.Pop();
+            else if (t[i].Is("select")) list = true;
+            else if (t[i].IsAny("from", "into", "where", "group", "order", "union", "having")) list = false;
+            else if (list && t[i].Kind == K.Str)
+            {
+                int p = Prev(t, i), n = Next(t, i);
+                if (p < 0 || !(t[p].Kind is K.Word or K.Quoted or K.Num || t[p].IsSym(")"))) continue;
+                if (t[p].IsAny("select", "distinct", "all", "like", "when", "then", "else", "and", "or", "not", "in", "is", "escape", "between", "top", "as")) continue;
+                if (t[p].Kind == K.Num && Prev(t, p) >= 0 && t[Prev(t, p)].Is("top")) continue;
+                if (n >= 0 && !t[n].IsSym(",") && !t[n].IsSym(")") && !t[n].IsAny("from", "into")) continue;
+                t[i] = Identifier(t[i].Text.TrimStart('N', 'n').Trim('\'').Replace("''", "'"));
+            }
+        }
+    }
+
+    // (SELECT x FROM ... [ORDER BY o] FOR XML PATH('')[, TYPE])[.value(...)]: the rows' x joined into one text
+    static void ForXmlPath(List<Tok> t)
+    {
+        for (int i = t.Count - 1; i >= 0; i--)
+        {
+            if (!t[i].Is("for") || !NextTok(t, i).Is("xml")) continue;
+            int open = i;
+            for (int depth = 0; open >= 0; open--)
+            {
+                if (t[open].IsSym(")")) depth++;
+                else if (t[open].IsSym("(") && --depth < 0) break;
+            }
+            if (open < 0) continue;
+            int close = Close(t, open), select = Next(t, open);
+            if (!t[select].Is("select")) continue;
+            int from = -1, order = -1;
+            for (int j = select, depth = 0; j < i; j++)
+            {
+                if (t[j].IsSym("(")) depth++;
+                else if (t[j].IsSym(")")) depth--;
+                else if (depth == 0 && from < 0 && t[j].Is("from")) from = j;
+                else if (depth == 0 && t[j].Is("order") && NextTok(t, j).Is("by")) order = j;
+            }
+            if (from < 0) continue;
+            string orderBy = order < 0 ? "" : " " + Text(t, order, i);
+            // .value('.[1]', 'nvarchar(max)') after the parenthesis
+            int dot = Next(t, close);
+            if (dot > 0 && t[dot].IsSym(".") && NextTok(t, dot).Is("value")) Remove(t, dot, Close(t, Next(t, Next(t, dot))));
+            Remove(t, order < 0 ? i : order, close - 1);
+            string items = string.Join(" || ", Arguments(t, select, from).Select(a => "CAST((" + Text(t, a.From, a.To) + ") AS text)"));
+            Remove(t, select + 1, from - 1);
+            t.Insert(select + 1, Raw($" string_agg({items}, ''{orderBy}) "));
+        }
     }
 
     static string Convert(string type, string expression, string style)

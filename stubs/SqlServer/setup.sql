@@ -121,3 +121,27 @@ CREATE TABLE msdb.sysjobhistory (instance_id integer, job_id uuid, step_id integ
 CREATE TABLE sqlserver_procedures (name text PRIMARY KEY, kind text, definition text);
 -- STRING_SPLIT(text, separator): its column value
 CREATE FUNCTION string_split(text, text) RETURNS TABLE (value citext) LANGUAGE sql IMMUTABLE AS 'SELECT * FROM string_to_table($1, $2)';
+
+-- a text column equal to a number (a list of codes written unquoted): SQL Server converts; bigint LIKE as integer LIKE
+CREATE FUNCTION sql_citext_eq_int(citext, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text = $2::text';
+CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = integer, FUNCTION = sql_citext_eq_int);
+CREATE FUNCTION sql_bigint_like(bigint, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
+CREATE OPERATOR ~~ (LEFTARG = bigint, RIGHTARG = text, FUNCTION = sql_bigint_like);
+-- STUFF(text, start, length, replacement)
+CREATE FUNCTION stuff(text, integer, integer, text) RETURNS text LANGUAGE sql IMMUTABLE
+  AS 'SELECT CASE WHEN $2 < 1 OR $2 > length($1) OR $3 < 0 THEN NULL ELSE overlay($1 placing $4 from $2 for $3) END';
+-- FORMAT(value, format) (the stand-in calls it sql_format): .NET's custom formats of numbers ('0000', '#,#0.00') and dates
+CREATE FUNCTION sql_format(numeric, text) RETURNS text LANGUAGE plpgsql IMMUTABLE AS $$
+DECLARE pattern text := $2; whole text; decimals text;
+BEGIN
+  IF pattern ~ '^[Nn]\d*$' THEN pattern := '#,0' || CASE WHEN pattern ~ '\d' AND substr(pattern, 2)::integer = 0 THEN ''
+    ELSE '.' || repeat('0', coalesce(nullif(substr(pattern, 2), '')::integer, 2)) END; END IF;
+  whole := split_part(pattern, '.', 1); decimals := split_part(pattern, '.', 2);
+  -- as many digits as the value has: .NET widens the whole part, to_char would print ###
+  whole := CASE WHEN whole LIKE '%,%' THEN '999,999,999,999,99' || lpad('', length(replace(replace(whole, '#', ''), ',', '')), '0')
+    ELSE '999999999999999' || replace(whole, '#', '') END;
+  RETURN to_char($1, 'FM' || whole || CASE WHEN decimals = '' THEN '' ELSE '.' || replace(decimals, '#', '9') END);
+END $$;
+CREATE FUNCTION sql_format(timestamp, text) RETURNS text LANGUAGE sql IMMUTABLE
+  AS $$SELECT to_char($1, replace(replace(replace(replace(replace(replace(replace(replace($2, 'yyyy', 'YYYY'), 'yy', 'YY'),
+    'dd', 'DD'), 'HH', 'HH24'), 'hh', 'HH12'), 'mm', 'MI'), 'ss', 'SS'), 'tt', 'AM'))$$;

@@ -301,5 +301,35 @@ namespace SqlServerStub.Tests
                 Assert.Equal("c", Select(connection, "EXEC ('SELECT Nombre FROM Stub_Copia')").Rows[0][0]);
             }
         }
+        // The reports' forms: 'Name' aliases without AS, FORMAT, STUFF over FOR XML PATH(''), ISNULL of two literals,
+        // a text column IN a list of numbers, LIKE on a bigint, and UPDATE X SET ... FROM T X JOIN ...
+        [Fact]
+        public void ReportFormsAliasesFormatForXmlAndUpdateFrom()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Reporte");
+                Run(connection, "Insert Into Stub_Reporte (Nombre, Activo, Monto, Fecha) Values ('7', 1, 1234.5, '20240105 14:09:10'), ('B&C', 0, 2, NULL)");
+                var row = Select(connection, "Select A.Id 'ID Fila', Case A.Activo When 1 Then 'Si' Else 'No' End 'Estado', A.Nombre N'Nombre Fila', " +
+                    "Format(A.Id, '0000') + ';' + Format(A.Monto, '#,#0.00') Cifras, Format(A.Fecha, 'dd/MM/yyyy HH:mm:ss') Fecha, IsNull('a', 'b') Letra, " +
+                    "STUFF((select ', ' + B.Nombre from Stub_Reporte B where B.Id >= A.Id order by B.Id FOR XML PATH(''), TYPE).value('.[1]', N'nvarchar(max)'), 1, 2, '') Lista, " +
+                    "IsNull((Select Stuff(', ' + Cast(B.Id As Varchar) + ',', 1, 2, '') From Stub_Reporte B Where B.Id = 99 For XML PATH ('')), '') Vacia " +
+                    "From Stub_Reporte A Where A.Nombre in (7) And A.Id Like '%' Order By A.Id").Rows[0];
+                Assert.Equal(new[] { "ID Fila", "Estado", "Nombre Fila" }, new[] { row.Table.Columns[0].ColumnName, row.Table.Columns[1].ColumnName, row.Table.Columns[2].ColumnName });
+                Assert.Equal("Si", row["Estado"]);
+                Assert.Equal("0001;1,234.50", row["Cifras"]);
+                Assert.Equal("05/01/2024 14:09:10", row["Fecha"]);
+                Assert.Equal("a", row["Letra"]);
+                Assert.Equal("7, B&C", row["Lista"]);
+                Assert.Equal("", row["Vacia"]);
+                Assert.Equal(1, Select(connection, "Select Count(*) From Stub_Reporte Where Cast(Id As bigint) Like '1%'").Rows[0][0]);
+                CreateTable(connection, "Stub_Reporte_Otra");
+                Run(connection, "Insert Into Stub_Reporte_Otra (Nombre, Activo, Monto) Values ('7', 1, 50)");
+                using (var command = new SqlCommand("UPDATE A SET A.Monto = A.Monto + O.Monto, Peso = 1 FROM Stub_Reporte A INNER JOIN Stub_Reporte_Otra O ON O.Nombre = A.Nombre WHERE O.Activo = 1", connection))
+                    Assert.Equal(1, command.ExecuteNonQuery());
+                Assert.Equal(1284.5m, Select(connection, "Select Monto From Stub_Reporte Where Nombre = '7'").Rows[0][0]);
+                Assert.Equal(2m, Select(connection, "Select Monto From Stub_Reporte Where Nombre = 'B&C'").Rows[0][0]);
+            }
+        }
 }
 }
