@@ -495,7 +495,7 @@ sealed partial class Session(TcpClient client)
             bool column = (item.Count == 1 || item.Count == 3 && item[1].IsSym(".")) && !last.Text.StartsWith("@");
             bool alias = item.Count >= 2 && last.Kind is K.Word or K.Quoted && !item[^2].IsSym(".") && !last.IsAny("end", "null");
             // a 'Name' alias, with AS or without
-            bool named = item.Count >= 2 && last.Kind == K.Str && (item[^2].IsAny("as", "end") || item[^2].Kind is K.Word or K.Quoted or K.Num || item[^2].IsSym(")"))
+            bool named = item.Count >= 2 && last.Kind == K.Str && (item[^2].IsAny("as", "end") || item[^2].Kind is K.Word or K.Quoted or K.Num or K.Str || item[^2].IsSym(")"))
                 && !item[^2].IsAny("like", "when", "then", "else", "select", "in", "and", "or");
             names.Add(named ? last.Text.TrimStart('N', 'n').Trim('\'').Replace("''", "'")
                 : column || alias ? (last.Kind == K.Quoted ? last.Text.Trim('"') : last.Kind == K.Word ? last.Text : "") : "");

@@ -407,7 +407,7 @@ static class Translator
             else if (list && t[i].Kind == K.Str)
             {
                 int p = Prev(t, i), n = Next(t, i);
-                if (p < 0 || !(t[p].Kind is K.Word or K.Quoted or K.Num || t[p].IsSym(")"))) continue;
+                if (p < 0 || !(t[p].Kind is K.Word or K.Quoted or K.Num or K.Str || t[p].IsSym(")"))) continue;
                 if (t[p].IsAny("select", "distinct", "all", "like", "when", "then", "else", "and", "or", "not", "in", "is", "escape", "between", "top", "as")) continue;
                 if (t[p].Kind == K.Num && Prev(t, p) >= 0 && t[Prev(t, p)].Is("top")) continue;
                 if (n >= 0 && !t[n].IsSym(",") && !t[n].IsSym(")") && !t[n].IsAny("from", "into")) continue;

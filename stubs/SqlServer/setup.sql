@@ -142,6 +142,7 @@ BEGIN
     ELSE '999999999999999' || replace(whole, '#', '') END;
   RETURN to_char($1, 'FM' || whole || CASE WHEN decimals = '' THEN '' ELSE '.' || replace(decimals, '#', '9') END);
 END $$;
+CREATE FUNCTION sql_format(double precision, text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT sql_format($1::numeric, $2)';
 CREATE FUNCTION sql_format(timestamp, text) RETURNS text LANGUAGE sql IMMUTABLE
   AS $$SELECT to_char($1, replace(replace(replace(replace(replace(replace(replace(replace($2, 'yyyy', 'YYYY'), 'yy', 'YY'),
     'dd', 'DD'), 'HH', 'HH24'), 'hh', 'HH12'), 'mm', 'MI'), 'ss', 'SS'), 'tt', 'AM'))$$;

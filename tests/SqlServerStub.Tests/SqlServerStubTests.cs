@@ -309,15 +309,16 @@ namespace SqlServerStub.Tests
             using (var connection = Open())
             {
                 CreateTable(connection, "Stub_Reporte");
-                Run(connection, "Insert Into Stub_Reporte (Nombre, Activo, Monto, Fecha) Values ('7', 1, 1234.5, '20240105 14:09:10'), ('B&C', 0, 2, NULL)");
-                var row = Select(connection, "Select A.Id 'ID Fila', Case A.Activo When 1 Then 'Si' Else 'No' End 'Estado', A.Nombre N'Nombre Fila', " +
-                    "Format(A.Id, '0000') + ';' + Format(A.Monto, '#,#0.00') Cifras, Format(A.Fecha, 'dd/MM/yyyy HH:mm:ss') Fecha, IsNull('a', 'b') Letra, " +
+                Run(connection, "Insert Into Stub_Reporte (Nombre, Activo, Monto, Fecha, Peso) Values ('7', 1, 1234.5, '20240105 14:09:10', 3), ('B&C', 0, 2, NULL, NULL)");
+                var row = Select(connection, "Select A.Id 'ID Fila', Case A.Activo When 1 Then 'Si' Else 'No' End 'Estado', A.Nombre N'Nombre Fila', '' 'Vacio', " +
+                    "Format(A.Id, '0000') + ';' + Format(A.Monto, '#,#0.00') + ';' + Format(A.Peso, '00') Cifras, Format(A.Fecha, 'dd/MM/yyyy HH:mm:ss') Fecha, IsNull('a', 'b') Letra, " +
                     "STUFF((select ', ' + B.Nombre from Stub_Reporte B where B.Id >= A.Id order by B.Id FOR XML PATH(''), TYPE).value('.[1]', N'nvarchar(max)'), 1, 2, '') Lista, " +
                     "IsNull((Select Stuff(', ' + Cast(B.Id As Varchar) + ',', 1, 2, '') From Stub_Reporte B Where B.Id = 99 For XML PATH ('')), '') Vacia " +
                     "From Stub_Reporte A Where A.Nombre in (7) And A.Id Like '%' Order By A.Id").Rows[0];
                 Assert.Equal(new[] { "ID Fila", "Estado", "Nombre Fila" }, new[] { row.Table.Columns[0].ColumnName, row.Table.Columns[1].ColumnName, row.Table.Columns[2].ColumnName });
                 Assert.Equal("Si", row["Estado"]);
-                Assert.Equal("0001;1,234.50", row["Cifras"]);
+                Assert.Equal("0001;1,234.50;03", row["Cifras"]);
+                Assert.Equal("", row["Vacio"]);
                 Assert.Equal("05/01/2024 14:09:10", row["Fecha"]);
                 Assert.Equal("a", row["Letra"]);
                 Assert.Equal("7, B&C", row["Lista"]);
