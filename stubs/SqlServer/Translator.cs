@@ -351,46 +351,60 @@ static class Translator
         t.Add(Raw($"DELETE FROM {table} WHERE ctid IN (SELECT {target}.ctid FROM {rest})"));
     }
 
-    // UPDATE X SET X.c = ... FROM T X JOIN ...: PostgreSQL's target is a table of its own, joined to X by row (ctid)
+    // UPDATE X SET X.c = ... FROM T X [INNER] JOIN B ON cond ... WHERE w: PostgreSQL names the target once, so it becomes
+    // UPDATE T AS X SET c = ... FROM B ... WHERE cond AND (w)
     static void UpdateFrom(List<Tok> t, int update)
     {
         int target = Next(t, update), set = Next(t, target);
         if (target < 0 || set < 0 || !t[set].Is("set")) return;
-        int from = -1;
-        for (int i = set, depth = 0; i < t.Count && from < 0; i++)
+        int from = -1, where = -1;
+        for (int i = set, depth = 0; i < t.Count; i++)
         {
             if (t[i].IsSym("(")) depth++;
             else if (t[i].IsSym(")")) depth--;
-            else if (depth == 0 && t[i].Is("from")) from = i;
+            else if (depth == 0 && from < 0 && t[i].Is("from")) from = i;
+            else if (depth == 0 && from > 0 && t[i].Is("where")) { where = i; break; }
         }
         if (from < 0) return;
-        string name = t[target].Text, table = null;
-        for (int i = from + 1; i < t.Count; i++)
+        string name = t[target].Text;
+        int table = Next(t, from), alias = Next(t, table), end = table;
+        if (alias > 0 && t[alias].Is("as")) alias = Next(t, alias);
+        bool aliased = alias > 0 && t[alias].Kind is K.Word or K.Quoted && !t[alias].IsAny("inner", "join", "left", "right", "full", "cross", "where", "with");
+        if (aliased) end = alias;
+        string tableName = t[table].Text, aliasName = aliased ? t[alias].Text : tableName;
+        if (!name.Equals(aliasName, StringComparison.OrdinalIgnoreCase) && !name.Equals(tableName, StringComparison.OrdinalIgnoreCase)) return;
+        int after = Next(t, end);
+        string condition = null;
+        int removeTo;
+        if (after < 0 || after == where) removeTo = (where < 0 ? t.Count : where) - 1;
+        else if (t[after].IsSym(",")) removeTo = after;
+        else if (t[after].Is("join") || t[after].Is("inner") && NextTok(t, after).Is("join"))
         {
-            if (!(t[i].Kind is K.Word or K.Quoted) || !string.Equals(t[i].Text, name, StringComparison.OrdinalIgnoreCase)) continue;
-            int p = Prev(t, i);
-            if (p >= 0 && t[p].Is("as")) p = Prev(t, p);
-            if (p >= 0 && t[p].IsAny("from", "join") || p >= 0 && t[p].IsSym(",")) { table = name; break; }
-            if (p >= 0 && t[p].Kind is K.Word or K.Quoted && !t[p].IsAny("on", "and", "or", "where", "set")) { table = t[p].Text; break; }
+            removeTo = t[after].Is("join") ? after : Next(t, after);
+            int on = -1, stop = where < 0 ? t.Count : where;
+            for (int i = removeTo, depth = 0; i < stop; i++)
+            {
+                if (t[i].IsSym("(")) depth++;
+                else if (t[i].IsSym(")")) depth--;
+                else if (depth == 0 && on < 0 && t[i].Is("on")) on = i;
+                else if (depth == 0 && on > 0 && t[i].IsAny("inner", "join", "left", "right", "full", "cross")) { stop = i; break; }
+            }
+            if (on < 0) return;
+            condition = Text(t, on + 1, stop);
+            if (where >= 0) { t.Add(Raw(")")); t.Insert(Next(t, where), Raw("(" + condition + ") AND (")); }
+            else t.Insert(stop, Raw(" WHERE " + condition + " "));
+            Remove(t, on, stop - 1);
         }
-        if (table == null) return;
+        else return;
+        // the target leaves the FROM list (the whole FROM when it was alone)
+        if (after < 0 || after == where) Remove(t, from, removeTo);
+        else Remove(t, table, removeTo);
         // SET X.c = ...: PostgreSQL names the column alone
         for (int i = from - 1; i > set; i--)
-            if (t[i].IsSym(".") && NextTok(t, i).Kind is K.Word or K.Quoted && Prev(t, i) is int q && q > set && string.Equals(t[q].Text, name, StringComparison.OrdinalIgnoreCase)
+            if (t[i].IsSym(".") && NextTok(t, i).Kind is K.Word or K.Quoted && Prev(t, i) is int q && q > set && (t[q].Text.Equals(name, StringComparison.OrdinalIgnoreCase) || t[q].Text.Equals(aliasName, StringComparison.OrdinalIgnoreCase))
                 && (t[Prev(t, q)].Is("set") || t[Prev(t, q)].IsSym(",")) && NextTok(t, Next(t, i)).IsSym("="))
                 Remove(t, q, i);
-        from = t.FindIndex(set, x => x.Is("from"));
-        int where = -1;
-        for (int i = from, depth = 0; i < t.Count; i++)
-        {
-            if (t[i].IsSym("(")) depth++;
-            else if (t[i].IsSym(")")) depth--;
-            else if (depth == 0 && t[i].Is("where")) { where = i; break; }
-        }
-        string match = $"sql_target.ctid = {name}.ctid";
-        if (where < 0) t.Add(Raw(" WHERE " + match));
-        else t.Insert(Next(t, where), Raw(match + " AND "));
-        t[target] = Raw(table + " AS sql_target");
+        t[target] = Raw(aliased ? tableName + " AS " + aliasName : tableName);
     }
 
     // SELECT a 'Name': a string after an item of a select list is its alias, as 'AS Name' is

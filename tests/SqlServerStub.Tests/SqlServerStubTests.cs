@@ -326,9 +326,10 @@ namespace SqlServerStub.Tests
                 Assert.Equal(1, Select(connection, "Select Count(*) From Stub_Reporte Where Cast(Id As bigint) Like '1%'").Rows[0][0]);
                 CreateTable(connection, "Stub_Reporte_Otra");
                 Run(connection, "Insert Into Stub_Reporte_Otra (Nombre, Activo, Monto) Values ('7', 1, 50)");
-                using (var command = new SqlCommand("UPDATE A SET A.Monto = A.Monto + O.Monto, Peso = 1 FROM Stub_Reporte A INNER JOIN Stub_Reporte_Otra O ON O.Nombre = A.Nombre WHERE O.Activo = 1", connection))
+                using (var command = new SqlCommand("UPDATE A SET A.Monto = A.Monto + O.Monto, Peso = 1 FROM Stub_Reporte A INNER JOIN Stub_Reporte_Otra O ON O.Nombre = A.Nombre WHERE O.Activo = 1 OR O.Activo = 1", connection))
                     Assert.Equal(1, command.ExecuteNonQuery());
-                Assert.Equal(1284.5m, Select(connection, "Select Monto From Stub_Reporte Where Nombre = '7'").Rows[0][0]);
+                Run(connection, "UPDATE Stub_Reporte SET Nombre = O.Nombre + '!' FROM Stub_Reporte A, Stub_Reporte_Otra O WHERE A.Nombre = O.Nombre AND A.Nivel IS NULL");
+                Assert.Equal(1284.5m, Select(connection, "Select Monto From Stub_Reporte Where Nombre = '7!'").Rows[0][0]);
                 Assert.Equal(2m, Select(connection, "Select Monto From Stub_Reporte Where Nombre = 'B&C'").Rows[0][0]);
             }
         }
