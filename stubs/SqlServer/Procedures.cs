@@ -448,9 +448,11 @@ sealed partial class Session
                 throw new JumpSignal(n.Break);
             case RaiseNode n:
                 {
-                    var args = SplitTop(n.Arguments);
-                    var list = args.Select(a => Translator.Text(n.Arguments, a.From, a.To)).ToList();
-                    if (n.Arguments.FirstOrDefault(x => x.Kind != K.Space).IsSym("(") && list.Count > 0) list[0] = list[0].TrimStart('(');
+                    // RAISERROR('msg', 16, 1) or RAISERROR 'msg'; THROW 50000, 'msg', 1
+                    var arguments = n.Arguments.Where(x => x.Kind != K.Space).ToList();
+                    if (arguments.Count > 1 && arguments[0].IsSym("(") && arguments[^1].IsSym(")")) arguments = arguments.GetRange(1, arguments.Count - 2);
+                    arguments = Spaced(arguments);
+                    var list = SplitTop(arguments).Select(a => Translator.Text(arguments, a.From, a.To)).ToList();
                     bool raiserror = list.Count != 3 || !int.TryParse(list[0], out _);
                     string message = raiserror ? list[0] : list[1];
                     using var command = new NpgsqlCommand("SELECT " + Translator.Translate(Translator.Tokenize(message), context), pg);

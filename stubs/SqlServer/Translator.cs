@@ -307,15 +307,23 @@ static class Translator
             }
             t.Insert(end, Raw(" LIMIT " + limit + " "));
         }
-        // ORDER BY of a UNION: SQL Server takes A.col for an output column, PostgreSQL only col
+        // ORDER BY of a UNION: SQL Server takes A.col for an output column, PostgreSQL only its output name (the
+        // first SELECT's alias of A.col, else col)
         for (int i = 0, depth = 0, union = -1; i < t.Count; i++)
         {
             if (t[i].IsSym("(")) depth++;
             else if (t[i].IsSym(")")) depth--;
             else if (depth == 0 && t[i].IsAny("union", "except", "intersect")) union = i;
             else if (depth == 0 && union >= 0 && t[i].Is("order") && NextTok(t, i).Is("by"))
+            {
+                var aliases = OutputAliases(t);
                 for (int j = t.Count - 1; j > i; j--)
-                    if (t[j].IsSym(".") && t[j - 1].Kind is K.Word or K.Quoted && j + 1 < t.Count && t[j + 1].Kind is K.Word or K.Quoted) Remove(t, j - 1, j);
+                    if (t[j].IsSym(".") && t[j - 1].Kind is K.Word or K.Quoted && j + 1 < t.Count && t[j + 1].Kind is K.Word or K.Quoted)
+                    {
+                        if (aliases.TryGetValue(t[j - 1].Text + "." + t[j + 1].Text, out var alias)) t[j + 1] = alias;
+                        Remove(t, j - 1, j);
+                    }
+            }
         }
         int firstWord = Next(t, -1);
         if (firstWord >= 0 && t[firstWord].Is("delete")) DeleteFrom(t, firstWord);
@@ -327,6 +335,26 @@ static class Translator
     }
 
     static void Remove(List<Tok> t, int from, int to) => t.RemoveRange(from, to - from + 1);
+
+    // The first SELECT's "A.col alias" / "A.col AS alias" items, by A.col.
+    static Dictionary<string, Tok> OutputAliases(List<Tok> t)
+    {
+        var map = new Dictionary<string, Tok>(StringComparer.OrdinalIgnoreCase);
+        int select = t.FindIndex(x => x.Is("select"));
+        var item = new List<Tok>();
+        for (int i = select + 1, depth = 0; select >= 0 && i < t.Count; i++)
+        {
+            if (t[i].IsSym("(")) depth++;
+            else if (t[i].IsSym(")")) depth--;
+            bool end = depth == 0 && (t[i].IsSym(",") || t[i].IsAny("from", "union"));
+            if (!end) { if (t[i].Kind != K.Space) item.Add(t[i]); continue; }
+            if (item.Count >= 4 && item[1].IsSym(".") && item[^1].Kind is K.Word or K.Quoted && (item.Count == 4 || item.Count == 5 && item[3].Is("as")))
+                map.TryAdd(item[0].Text + "." + item[2].Text, item[^1]);
+            item.Clear();
+            if (!t[i].IsSym(",")) break;
+        }
+        return map;
+    }
 
     // DELETE [FROM] X FROM T A JOIN ... WHERE ...: the rows of X's table that the joined query gives
     static void DeleteFrom(List<Tok> t, int delete)

@@ -267,6 +267,10 @@ namespace SqlServerStub.Tests
                     using (var reader = command.ExecuteReader()) { Assert.True(reader.Read()); Assert.Equal(2, reader.GetInt32(0)); }
                 }
                 Assert.Equal(2.5m, Select(connection, "Select Monto From Stub_Proc Where Nombre = 'Ana-2'").Rows[0][0]);
+                Assert.Equal("Ana-0", Select(connection, "Select distinct P.Id Clave, P.Nombre Etiqueta From Stub_Proc P Where P.Monto > 0 " +
+                    "Union Select distinct P.Id Clave, P.Nombre Etiqueta From Stub_Proc P Where P.Id < 0 Order by P.Nombre").Rows[0]["Etiqueta"]);
+                var raised = Assert.Throws<SqlException>(() => Run(connection, "IF 1 = 1 RAISERROR('Sin saldo', 16, 1)"));
+                Assert.Contains("Sin saldo", raised.Message);
                 var missing = Assert.Throws<SqlException>(() => Run(connection, "Exec dbo.Stub_Proc_Agregar"));
                 Assert.Contains("@nombre", missing.Message, StringComparison.OrdinalIgnoreCase);
             }
