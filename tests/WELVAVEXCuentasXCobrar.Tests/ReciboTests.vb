@@ -121,4 +121,55 @@ Public Class ReciboTests
         Assert.Equal("Cuenta no definida en el Catálogo. 9999", vNota.MSG_Error)
         Assert.Equal(0, CInt(Ejecutar("Select Count(*) From cxc_Notas Where Empresa = 16000 And Numero = 'N16-2'")))
     End Sub
+    ' The Sage interface (a shared setting) is set for this test only and restored after it.
+    <Fact>
+    Public Sub Aplicar_con_Sage_paga_la_mora_del_documento_y_recalcula_vencidas_del_cliente()
+        For Each vTabla In {"cxc_Clientes", "CxC_Facturas", "cxc_Contadores", "cxc_Recibos", "cxc_DetalleReciboCuentas", "cxc_ReciboFormaPago", "cxc_Cuotas"}
+            Ejecutar("Delete From " & vTabla & " Where Empresa = 16000")
+        Next
+        Ejecutar("Delete From cxc_DetalleDocumentos Where id_empresa = 16000")
+        Ejecutar("Delete From CXC_Recibo Where Emp_Id = 16000")
+        Ejecutar("Delete From CXC_Recibo_Pago Where Emp_Id = 16000")
+        Ejecutar("Insert Into cxc_Clientes (Empresa, ID, Numero, Plazo, Saldo_Acreedor, Moneda, Vencidas) Values (16000, 16001, 16001, 30, 0, 1, 0)")
+        Ejecutar("Insert Into CxC_Facturas (Empresa, Tipo, Numero, Cliente, Saldo, Estado, Vencimiento, Mora_Pagada) Values (16000, 4, 'F16-M', 16001, 100, 1, '2025-12-01', 5)")
+
+        Dim vPagos As New DataTable()
+        For Each vColumna In {"Tipo_Id", "Numero", "Descripcion", "Aprovacion", "Moneda_Id", "Banco_Id", "MonederoTarj_Id", "Tarjeta_id", "Total", "Total_Moneda",
+                              "Total_Tipo_Cambio", "Suc_Ref", "Caj_Ref", "Fac_Ref", "Autorizador_Id", "Pago_Retirado", "Cierre_Id"}
+            vPagos.Columns.Add(vColumna, GetType(Object))
+        Next
+        vPagos.Rows.Add(1, "", "Efectivo", "", 1, 0, "", 0, 20, 20, 1, 0, 0, 0, 0, False, 9)
+        Dim vDetalle As New DataTable()
+        For Each vColumna In {"Tipo", "TipoDoc", "Numero", "ID", "Fecha", "Moneda", "Saldo", "Saldo_nuevo", "Mora", "Mora_nuevo", "Abono", "Tramite"}
+            vDetalle.Columns.Add(vColumna, GetType(Object))
+        Next
+        ' A payment of 20 against a late fee of 40 that drops to 30: 10 of late fee is paid, no capital.
+        vDetalle.Rows.Add(1, 4, "F16-M", 0, New Date(2026, 1, 5), 1, 100, 100, 40, 30, 20, 0)
+
+        Dim vAnterior As Object = Ejecutar("Select Parametro_Valor From Parametro_Generales Where Parametro_Nombre = 'Interfaz_Financiera'")
+        If vAnterior Is Nothing Then Ejecutar("Insert Into Parametro_Generales (Parametro_Nombre, Parametro_Valor) Values ('Interfaz_Financiera', 'Sage')")
+        Try
+            Ejecutar("Update Parametro_Generales Set Parametro_Valor = 'Sage' Where Parametro_Nombre = 'Interfaz_Financiera'")
+            Dim vFas As TTransaction = Transaccion()
+            Dim vRecibo As New TCXCRecibo(Transaccion().Conexion, vFas)
+            vRecibo.Col = Recibo("")
+            vRecibo.Col.Emp_Id = 16000 : vRecibo.Col.Monto = 20 : vRecibo.Col.Saldo = 20
+            vRecibo.Col.Pago = New DataSet() : vRecibo.Col.Pago.Tables.Add(vPagos)
+            vRecibo.Col.Detalle = New DataSet() : vRecibo.Col.Detalle.Tables.Add(vDetalle)
+            vRecibo.Col_Nota = Nothing : vRecibo.Col_NotaMora = Nothing
+            Dim vNumero As String = ""
+            Assert.True(vRecibo.Aplicar("77", "Abono", "", "", vNumero), vRecibo.MSG_Error)
+
+            Assert.Equal(15.0, CDbl(Ejecutar("Select Mora_Pagada From CxC_Facturas Where Empresa = 16000 And Numero = 'F16-M'")))
+            Assert.Equal(10.0, CDbl(Ejecutar("Select Abono From cxc_DetalleDocumentos Where id_empresa = 16000 And TipoDocPadre = 2 And NumDocPadre = '" & vRecibo.Col.Numero & "' And NumDocDetalle = 'F16-M'")))
+            ' The invoice is past due with a balance: the customer is marked with overdue documents.
+            Assert.True(CBool(Ejecutar("Select Vencidas From cxc_Clientes Where Empresa = 16000 And ID = 16001")))
+        Finally
+            If vAnterior Is Nothing Then
+                Ejecutar("Delete From Parametro_Generales Where Parametro_Nombre = 'Interfaz_Financiera'")
+            Else
+                Ejecutar("Update Parametro_Generales Set Parametro_Valor = '" & CStr(vAnterior).Replace("'", "''") & "' Where Parametro_Nombre = 'Interfaz_Financiera'")
+            End If
+        End Try
+    End Sub
 End Class
