@@ -44,12 +44,11 @@ Public Class InterfaceCxcTests
         End Using
     End Function
 
-    <Fact>
-    Public Sub Factura_con_interfaz_Automatica_llega_a_CxC_Facturas()
-        Dim vEmpresa As Integer = 21000 + New Random().Next(0, 900)
-        Dim vFacturaId As Long = 7000 + New Random().Next(0, 900)
+    ' Saves an invoice of company pEmpresa (branch 2, register 3, customer 55, 30 days) with pInterfaz as the
+    ' financial interface, waits until pListo holds (the Automatica interface runs on its own thread), restores the settings.
+    Private Shared Sub Guardar_Factura(pInterfaz As String, pEmpresa As Integer, pFacturaId As Long, pListo As Func(Of Boolean))
         Dim vParametros As New Dictionary(Of String, String) From {
-            {"Interfaz_Financiera", "Automatica"}, {"Mantenimientos_Base_FAS", "SI"}, {"Transmitir_CXC_Auto", "NO"}}
+            {"Interfaz_Financiera", pInterfaz}, {"Mantenimientos_Base_FAS", "SI"}, {"Transmitir_CXC_Auto", "NO"}}
         Dim vAnteriores As New Dictionary(Of String, Object)
         For Each vNombre In vParametros.Keys
             vAnteriores(vNombre) = Escalar("Select Parametro_Valor From Parametro_Generales Where Parametro_Nombre = @p0", vNombre)
@@ -81,23 +80,16 @@ Public Class InterfaceCxcTests
                     vFila(vColumna) = 0
                 End If
             Next
-            vFila("Emp_Id") = vEmpresa : vFila("TipoDoc_id") = 1 : vFila("Suc_Id") = 2 : vFila("Caja_Id") = 3
-            vFila("Factura_Id") = vFacturaId : vFila("Cliente_Id") = 55 : vFila("Cliente_Plazo") = 30
+            vFila("Emp_Id") = pEmpresa : vFila("TipoDoc_id") = 1 : vFila("Suc_Id") = 2 : vFila("Caja_Id") = 3
+            vFila("Factura_Id") = pFacturaId : vFila("Cliente_Id") = 55 : vFila("Cliente_Plazo") = 30
             vFila("Subtotal") = 100 : vFila("Total") = 113
             vFactura.Encabezado.Rows.Add(vFila)
             Assert.True(vFactura.Insert(), vFactura.MSG_Error)
 
-            ' The interface runs on its own thread: wait for its row.
-            Dim vNumero As String = "2-3-" & vFacturaId
-            Dim vFilas As Integer = 0
             For i As Integer = 1 To 100
-                vFilas = CInt(Escalar("Select Count(*) From CxC_Facturas Where Empresa = @p0 And Numero = @p1", vEmpresa, vNumero))
-                If vFilas > 0 Then Exit For
+                If pListo() Then Exit For
                 Threading.Thread.Sleep(100)
             Next
-            Assert.Equal(1, vFilas)
-            Assert.Equal("55|1|113|113|2026-02-04", CStr(Escalar("Select Cast(Cliente As varchar(10)) + '|' + Cast(Estado As varchar(5)) + '|' + Cast(Monto As varchar(20)) + '|' + " &
-                "Cast(Saldo As varchar(20)) + '|' + Convert(varchar(10), Vencimiento, 120) From CxC_Facturas Where Empresa = @p0 And Numero = @p1", vEmpresa, vNumero)))
         Finally
             For Each vPar In vAnteriores
                 If vPar.Value Is Nothing Then
@@ -107,5 +99,28 @@ Public Class InterfaceCxcTests
                 End If
             Next
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub Factura_con_interfaz_Automatica_llega_a_CxC_Facturas()
+        Dim vEmpresa As Integer = 21000 + New Random().Next(0, 900)
+        Dim vFacturaId As Long = 7000 + New Random().Next(0, 900)
+        Dim vNumero As String = "2-3-" & vFacturaId
+        Dim vConsulta As String = "From CxC_Facturas Where Empresa = @p0 And Numero = @p1"
+        Guardar_Factura("Automatica", vEmpresa, vFacturaId, Function() CInt(Escalar("Select Count(*) " & vConsulta, vEmpresa, vNumero)) > 0)
+        Assert.Equal(1, CInt(Escalar("Select Count(*) " & vConsulta, vEmpresa, vNumero)))
+        Assert.Equal("55|1|113|113|2026-02-04", CStr(Escalar("Select Cast(Cliente As varchar(10)) + '|' + Cast(Estado As varchar(5)) + '|' + Cast(Monto As varchar(20)) + '|' + " &
+            "Cast(Saldo As varchar(20)) + '|' + Convert(varchar(10), Vencimiento, 120) " & vConsulta, vEmpresa, vNumero)))
+    End Sub
+
+    ' Any other interface stages the invoice for SAP (PV_Interface_Facturas_SAP) in the invoice's own transaction.
+    <Fact>
+    Public Sub Factura_con_otra_interfaz_queda_en_SAP_Factura_Encabezado_sin_numero_SAP()
+        Dim vEmpresa As Integer = 21000 + New Random().Next(0, 900)
+        Dim vFacturaId As Long = 8000 + New Random().Next(0, 900)
+        Guardar_Factura("SAP", vEmpresa, vFacturaId, Function() True)
+        Assert.Equal("2-3-" & vFacturaId & "|55|0|2026-02-04", CStr(Escalar("Select Documento + '|' + Cast(Cliente_id As varchar(10)) + '|' + Cast(Numero_Factura_SAP As varchar(10)) + '|' + " &
+            "Convert(varchar(10), Factura_Vencimiento, 120) From SAP_Factura_Encabezado Where Emp_Id = @p0 And Factura_Id = @p1", vEmpresa, vFacturaId)))
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From CxC_Facturas Where Empresa = @p0 And Numero = @p1", vEmpresa, "2-3-" & vFacturaId)))
     End Sub
 End Class
