@@ -55,7 +55,11 @@ sealed class ColumnCatalog
             if (Databases.TryGetValue(pg.Database, out var catalog)) return catalog;
             using (var exists = new NpgsqlCommand("SELECT to_regclass('sqlserver_columns') IS NOT NULL", pg))
                 if (!(bool)exists.ExecuteScalar())
+                {
                     using (var setup = new NpgsqlCommand(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "setup.sql")), pg)) setup.ExecuteNonQuery();
+                    // the types setup.sql made (citext) are unknown to the connections' type cache until it is read again
+                    pg.ReloadTypes();
+                }
             catalog = new ColumnCatalog();
             catalog.Load(pg);
             return Databases[pg.Database] = catalog;
