@@ -32,7 +32,9 @@ env -u WELVAVEX_BUILD dotnet build 007_ServiciosWCF/src/ServiciosWCF.vbproj -nol
 # HKLM\Software\CyvoDor\Config\<name> (Conexion, Tipo): the names are GalvoVel's members. Under
 # fastcgi My.Settings comes empty (the reports' LDOPERACION went to the registry), so every name gets one.
 export MONO_REGISTRY_PATH="$state/registry"
-value="$(printf '%s' "$connection" | sed 's/&/\&amp;/g; s/</\&lt;/g')"
+# Enlist=false: under Mono the site's operations run inside an ambient transaction that SqlClient would enlist each
+# pooled connection in, keeping it open (and its locks) across requests.
+value="$(printf '%s;Enlist=false' "$connection" | sed 's/&/\&amp;/g; s/</\&lt;/g')"
 for name in $(sed -n '/^Public Enum GalvoVel/,/^End Enum/s/^ *\([A-Za-z_0-9]*\) = [0-9]*.*/\1/p' 010_WELVAVEXAccesoDatos/src/TTransaction.vb); do
   key="$MONO_REGISTRY_PATH/LocalMachine/software/cyvodor/config/$(echo "$name" | tr 'A-Z' 'a-z')"
   mkdir -p "$key"
