@@ -423,7 +423,25 @@ static class Translator
             else t.Insert(stop, Raw(" WHERE " + condition + " "));
             Remove(t, on, stop - 1);
         }
-        else return;
+        else
+        {
+            // another join (LEFT ...): the target's rows that the joined query gives, by ctid
+            var assignments = new List<Tok>();
+            for (int i = set + 1, depth = 0, start = set + 1; i < from; i++)
+            {
+                if (t[i].IsSym("(")) depth++;
+                else if (t[i].IsSym(")")) depth--;
+                // a qualified column to set (A.col = ...) loses its qualifier
+                if (i == start && t[i].Kind != K.Space && NextTok(t, i).IsSym(".")) { i = Next(t, i); start = -1; continue; }
+                if (i == start && t[i].Kind == K.Space) start++;
+                if (depth == 0 && t[i].IsSym(",")) start = i + 1;
+                assignments.Add(t[i]);
+            }
+            string rest = Text(t, from + 1);
+            t.RemoveRange(update, t.Count - update);
+            t.Add(Raw($"UPDATE {tableName} AS {aliasName} SET {Text(assignments)} WHERE {aliasName}.ctid IN (SELECT {aliasName}.ctid FROM {rest})"));
+            return;
+        }
         // the target leaves the FROM list (the whole FROM when it was alone)
         if (after < 0 || after == where) Remove(t, from, removeTo);
         else Remove(t, table, removeTo);

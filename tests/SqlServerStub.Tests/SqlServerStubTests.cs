@@ -299,6 +299,8 @@ namespace SqlServerStub.Tests
                 Run(connection, "CREATE FUNCTION dbo.Stub_Nombres(@Activo bit) RETURNS TABLE AS RETURN (SELECT Nombre FROM Stub_Func WHERE Activo = @Activo)\r\nGO");
                 Run(connection, "CREATE PROCEDURE dbo.Stub_Quitar @Lista varchar(100) AS\r\nSET NOCOUNT ON\r\nDELETE C FROM Stub_Copia C INNER JOIN dbo.Stub_Nombres(1) N ON N.Nombre = C.Nombre\r\nGO");
                 Run(connection, "EXEC dbo.Stub_Quitar ''");
+                Run(connection, "Update Stub_Func Set Nombre = 'sin copia' From Stub_Func A Left Join Stub_Copia C ON C.Nombre = A.Nombre WHERE C.Nombre is null");
+                Assert.Equal(2, Select(connection, "SELECT COUNT(*) FROM Stub_Func WHERE Nombre = 'sin copia'").Rows[0][0]);
                 Assert.Equal("c", Select(connection, "SELECT Nombre FROM Stub_Copia").Rows[0][0]);
                 Assert.Equal(1, Select(connection, "DECLARE @s varchar(200) = 'SELECT COUNT(*) AS N FROM Stub_' + 'Copia WHERE Nombre = @n'\r\n" +
                     "EXEC sp_executesql @s, N'@n varchar(10)', @n = 'c'").Rows[0]["N"]);
