@@ -178,7 +178,7 @@ GO
 -- Tables first read by 008 (suggestion, purchase centre, negotiation, catalogues it joins).
 -- Articulo_Bonificacion: first read at TSugeridoDetalle.vb.
 CREATE TABLE Articulo_Bonificacion (
-    Bonificacion_Cantidad float NULL,
+    Bonificacion_Cantidad decimal(18,4) NULL,
     Bonificacion_Bonificacion float NULL,
     emp_id int NULL,
     Prov_Id int NULL,

@@ -1792,7 +1792,7 @@ CREATE TABLE Monedero_Tarjetas_Activas (
 GO
 -- 011_WELVAVEXCatalogos/src/TMonederoTarjeta.vb:878
 CREATE TABLE Monedero_Tarjetas_Mov_Histo_Temporal (
-    Mov_Acumula varchar(255) NULL,
+    Mov_Acumula float NULL,
     Emp_Id int NULL,
     MonederoTarj_Id varchar(255) NULL,
     Factura_Fecha_Doc_Origen datetime NULL
