@@ -826,7 +826,7 @@ CREATE TABLE Autorizador_Servicio_Bitacora (
     Bitacora_Origen varchar(255) NULL,
     Bitacora_Fecha_Respuesta_Autorizador datetime NULL,
     Bitacora_Operador varchar(255) NULL,
-    Bitacora_Id bigint NULL
+    Bitacora_Id bigint IDENTITY(1,1) NOT NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TAutorizadorServicioXServicio.vb:35
@@ -2258,7 +2258,7 @@ CREATE TABLE Servicio_Externo_Bitacora_Actualizacion (
     Proceso_Estado varchar(255) NULL,
     Proceso_Mensaje varchar(255) NULL,
     Proceso_Fec_Insercion datetime NULL,
-    Bitacora_Id bigint NULL
+    Bitacora_Id bigint IDENTITY(1,1) NOT NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TServicioExternoComision.vb:41

@@ -79,7 +79,26 @@ Public Class TArticuloFavoritos
 
     Public Overrides Function Modify() As Boolean
         Try
-            Return True
+            Dim pCommand As TUpdate = New TUpdate(_Transaccion.Conexion)
+            With pCommand
+                .Table = "PV_Favoritos_Articulos"
+
+                .SetValue("Articulo_Orden", New TValue(_Cols.Articulo_Orden))
+                .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
+                .SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
+
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+
+                If (.Execute) Then
+                    Return True
+                Else
+                    Metodos.Save_Msg(Me, .MSG_Error, "Modify")
+                    _MsgError = .MSG_Error
+                    Return False
+                End If
+            End With
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message

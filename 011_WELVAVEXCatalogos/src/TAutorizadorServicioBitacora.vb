@@ -112,8 +112,20 @@ Public Class TAutorizadorServicioBitacora
 
     Public Overrides Function Remove() As Boolean
         Try
-            Return True
+            Dim Del As New TDelete(_Transaccion.Conexion)
+            Del.Table = "Autorizador_Servicio_Bitacora"
+            Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Del.Where(New TField("Autorizador_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Autorizador_Id))
+            If Del.Execute = True Then
+                Return True
+            Else
+                Save_Msg(Me, Del.MSG_Error, "Remove")
+                _MsgError = Del.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
+            Save_Msg(Me, ex.Message, "Remove")
+            _MsgError = ex.Message
             Return False
         End Try
     End Function

@@ -67,12 +67,28 @@ Public Class TCategoriaFavoritos
     End Function
 
     Public Overrides Function Modify() As Boolean
-
+        Dim upd As WELVAVEX.AccesoDatos.TUpdate
 
         Try
 
-            Return True
+            upd = New TUpdate(_Transaccion.Conexion)
 
+            With upd
+                .Table = "PV_Favoritos_Categorias"
+                .SetValue("Categoria_Orden", New TValue(_Cols.Categoria_Orden))
+                .SetValue("Categoria_Fec_Actualizacion", New TValue(Now))
+                .SetValue("Usuario_Id", New TValue(_Cols.Usuario))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+
+                If .Execute Then
+                    Return True
+                Else
+                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, .MSG_Error, "Modify")
+                    _MsgError = .MSG_Error
+                    Return False
+                End If
+            End With
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message

@@ -1347,8 +1347,22 @@ Public Class TCliente
         End Try
     End Function
 
+    ''' <summary>
+    ''' pDt holds the client's programs, one row each with EmpId and CFId. Each program is saved
+    ''' the way TClienteFrecuente.SalvarClientesCFActivos saves its plan, one row at a time.
+    ''' </summary>
     Public Function SalvarProgramaCFActivos(ByVal pDt As System.Data.DataTable) As Boolean
         Try
+            Dim Programa As System.Data.DataTable = pDt.Clone()
+            For Each Fila As System.Data.DataRow In pDt.Rows
+                Programa.Rows.Clear()
+                Programa.ImportRow(Fila)
+                Dim CF As New TClienteFrecuente(_Transaccion.Conexion)
+                If Not CF.SalvarClientesCFActivos(Programa) Then
+                    _MsgError = CF.MSG_Error
+                    Return False
+                End If
+            Next
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)

@@ -51,7 +51,21 @@ Public Class TClienteTipoObservacion
 
     Public Overrides Function Modify() As Boolean
         Try
-            Return True
+            Dim Qry As New TUpdate(_Transaccion.Conexion)
+            Qry.Table = "Cliente_Tipo_Observacion"
+            Qry.SetValue("Cliente_Tipo_Obser_Tipo", New TValue(Col.Cliente_Tipo_Obser_Tipo))
+            Qry.SetValue("GrupoObs_Id", New TValue(Col.GrupoObs_Id))
+            Qry.SetValue("Cliente_Tipo_Obser_Fec_Actualizacion", New TValue(Now))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+            Qry.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(Col.Cliente_Id))
+            Qry.Where(New TField("Tipo_Id"), OperadoresFiltros.Igual, New TValue(Col.Tipo_Id))
+            If Qry.Execute Then
+                Return True
+            Else
+                MENSAJES.Save_Msg(Me, Qry.MSG_Error, "Modify")
+                Me._MsgError = Qry.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message

@@ -138,7 +138,30 @@ Public Overrides Function ListKey() As Boolean
 
    Public Overrides Function List(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As Boolean
        Try
-           Return True
+           Dim TSQL As New TQuery(Me._Transaccion.Conexion)
+           With TSQL
+				.Selected(New TField("A", "Bitacora_Id"))
+				.Selected(New TField("A", "Emp_Id"))
+				.Selected(New TField("A", "Autorizador_Id"))
+				.Selected(New TField("A", "Servicio_Id"))
+				.Selected(New TField("A", "Proceso_Id"))
+				.Selected(New TField("A", "Proceso_Nombre"))
+				.Selected(New TField("A", "Proceso_Estado"))
+				.Selected(New TField("A", "Proceso_Mensaje"))
+				.Selected(New TField("A", "Proceso_Fec_Insercion"))
+				.From(New TFrom("Servicio_Externo_Bitacora_Actualizacion", "A", True))
+			.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual_, New TValue(Param.Empresa))
+			If .Open Then
+				_Eof = (.RowCount <= 0)
+				MyBase.Clear()
+				_Data.Tables.Add(.Data)
+				_MsgError = ""
+				_Cols.Initialize()
+				Return True
+			Else
+                   Throw New System.Exception(.MSG_Error)
+               End If
+           End With
        Catch ex As Exception
            Save_Msg(Me, ex.Message, ex.Source)
            Me._MsgError = ex.Message

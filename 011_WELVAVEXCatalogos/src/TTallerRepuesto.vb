@@ -79,8 +79,28 @@ Public Class TTallerRepuesto
 
     Public Overrides Function Modify() As Boolean
         Try
+            Dim ox As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
+            ox.Table = "Taller_Reparacion_Repuesto"
+            ox.SetValue("Suc_Id", New TValue(_Cols.Suc_Id))
+            ox.SetValue("Bodega_Id", New TValue(_Cols.Bodega_Id))
+            ox.SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
+            ox.SetValue("Tecnico_Id", New TValue(_Cols.Tecnico_Id))
+            ox.SetValue("Articulo_Id", New TValue(_Cols.Articulo_Id))
+            ox.SetValue("Repuesto_Cantidad", New TValue(_Cols.Cantidad))
+            ox.SetValue("Repuesto_Fec_Actualizacion", New TValue(Now))
 
-            Return True
+            ox.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            ox.Where(New TField("Taller_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Taller_Id))
+            ox.Where(New TField("Reparacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Reparacion_Id))
+            ox.Where(New TField("Repuesto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Repuesto_Id))
+
+            If ox.Execute() Then
+                Return True
+            Else
+                Save_Msg(Me, ox.MSG_Error, "Update")
+                _MsgError = ox.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Update")
             _MsgError = ex.Message

@@ -24,8 +24,23 @@ Public Class TTiempo
 
     Public Overrides Function Insert() As Boolean
         Try
+            Dim Sql As TInsert = New TInsert(_Transaccion.Conexion)
+            Sql.Table = "Exp_Tiempo"
 
-            Return True
+            Sql.Into("Emp_id", New TValue(_Cols.Emp_id))
+            Sql.Into("Estatus_Id", New TValue(_Cols.Estatus_Id))
+            Sql.Into("Tiempo_Nombre", New TValue(_Cols.Nombre))
+            Sql.Into("Tiempo_Maximo", New TValue(_Cols.Maximo))
+            Sql.Into("Tiempo_Cambio", New TValue(_Cols.Cambio))
+            Sql.Into("Tiempo_Fec_Actualizacion", New TValue(_Cols.Fec_Actializacion))
+
+            If Sql.Execute() Then
+                Return True
+            Else
+                Save_Msg(Me, Sql.MSG_Error, "Insert")
+                _MsgError = Sql.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Insert")
             _MsgError = ex.Message
@@ -68,8 +83,19 @@ Public Class TTiempo
 
     Public Overrides Function Remove() As Boolean
         Try
+            Dim Sql As TDelete = New TDelete(_Transaccion.Conexion)
+            Sql.Table = "Exp_Tiempo"
 
-            Return True
+            Sql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Sql.Where(New TField("Estatus_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Estatus_Id))
+
+            If Sql.Execute() Then
+                Return True
+            Else
+                Save_Msg(Me, Sql.MSG_Error, "Remove")
+                _MsgError = Sql.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Insert")
             _MsgError = ex.Message

@@ -43,8 +43,14 @@ Public Class TPrecioParametroCosto
     End Function
 
     Public Overrides Function Modify() As Boolean
+        Dim Sql As WELVAVEX.AccesoDatos.TUpdate
         Try
-            Return True
+            Sql = New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
+            Sql.Table = "Precio_Parametro_Costo"
+            Sql.SetValue("Parametro_Fec_Actualizacion", New TValue(Now()))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.DefDesc_Id))
+            If Sql.Execute = True Then Return True Else Save_Msg(Me, Sql.MSG_Error, "Update") : _MsgError = Sql.MSG_Error : Return False
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Update")
             _MsgError = ex.Message

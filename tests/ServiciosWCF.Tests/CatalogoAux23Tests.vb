@@ -230,6 +230,20 @@ Public Class CatalogoAux23Tests
     End Sub
 
     <Fact>
+    Public Sub Aux3_RepuestoDeReparacion_SeModifica()
+        Dim llave = Token()
+        Dim datos As TRegTallerRepuesto = Nothing
+        Dim detalle = Reparacion(datos)
+        Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Insert(llave, datos, detalle))
+
+        datos.Repuesto_Id = 1
+        datos.Articulo_Id = "R" & datos.Reparacion_Id
+        datos.Cantidad = 5
+        Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Update(llave, datos))
+        Assert.Equal(5L, CLng(Escalar("Select Repuesto_Cantidad From Taller_Reparacion_Repuesto Where Emp_Id = @p0 And Reparacion_Id = @p1 And Repuesto_Id = 1", Emp, datos.Reparacion_Id)))
+    End Sub
+
+    <Fact>
     Public Sub Aux3_RepuestosEnGarantia_NoSalenDeBodegaYMarcanLaReparacion()
         Dim llave = Token()
         Dim datos As TRegTallerRepuesto = Nothing

@@ -225,4 +225,39 @@ Public Class CatalogoMasTests
         Assert.Equal(21, New WCFCatalogo().ParametroSucursal_List(llave, Emp, 1).Dias_Vencimiento_Apartado)
         Assert.Equal(701501, New WCFCatalogoAux().Caja_ListKey(llave, Emp, 1, cajaId).SubDoc_Id)
     End Sub
+    ' Authorizer log: the delete takes every entry of the company's authorizer.
+    <Fact>
+    Public Sub BitacoraDeAutorizador_SeBorraPorAutorizador()
+        Dim llave = Token()
+        Dim autorizadorId = New Random().Next(1000, 1000000)
+        Dim entrada As New TRegAutorizadorServicioBitacora With {.Emp_Id = Emp, .Suc_id = 1, .Caja_id = 1, .Autorizador_Id = autorizadorId, .Referencia = "R7015", .Usuario = "admin",
+            .CodigoInterno = "", .CodigoRespuesta = "", .Autorizacion = "", .ImpresionTicket = "", .Mensaje1 = "", .Mensaje2 = "", .Estado = "PE", .Fecha = Now, .Fecha_Respuesta = Now,
+            .Servicio_Codigo_Externo = "", .Origen_Transaccion = "", .Fecha_Respuesta_Autorizador = Now}
+        Assert.StartsWith("ID:", New WCFCatalogo().Autorizador_Servicio_Bitacora_Insert(llave, entrada))
+        Assert.Equal(1, Entradas(autorizadorId))
+        Assert.Equal("", New WCFCatalogo().Autorizador_Servicio_Bitacora_Delete(llave, Emp, autorizadorId))
+        Assert.Equal(0, Entradas(autorizadorId))
+    End Sub
+
+    Private Shared Function Entradas(pAutorizador_Id As Integer) As Integer
+        Dim t As New WELVAVEX.AccesoDatos.TTransaction(New WELVAVEX.AccesoDatos.Acceso_MSSQLServer(RegistroMaestro.Cadena, WELVAVEX.AccesoDatos.TipoBaseDatos.MSSQL))
+        Dim q As New WELVAVEX.AccesoDatos.TQuery(t.Conexion)
+        q.Selected(New WELVAVEX.AccesoDatos.TField("A", "Bitacora_Referencia"))
+        q.From(New WELVAVEX.AccesoDatos.TFrom("Autorizador_Servicio_Bitacora", "A", True))
+        q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Emp))
+        q.Where(New WELVAVEX.AccesoDatos.TField("A", "Autorizador_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pAutorizador_Id))
+        Assert.True(q.Open, q.MSG_Error)
+        t.Conexion.Close()
+        Return q.RowCount
+    End Function
+
+    ' External-service update log: the company's entries are listed.
+    <Fact>
+    Public Sub BitacoraDeActualizacion_SeLista()
+        Dim llave = Token()
+        Dim proceso = "Proceso 7015 " & New Random().Next(1000, 1000000)
+        Assert.Equal("", New WCFCatalogo().ServicioExternoBitacoraActualizacion_Insert(llave, New TRegServicioExternoBitacoraActualizacion With {.Emp_Id = Emp, .Autorizador_Id = 1, .Servicio_Id = 1, .Proceso_Id = 1, .Proceso_Nombre = proceso, .Proceso_Estado = "OK", .Proceso_Mensaje = ""}))
+        Dim lista = New WCFCatalogo().ServicioExternoBitacoraActualizacion_List(llave, New ParamFilter With {.Empresa = Emp})
+        Assert.Single(lista.Tables(0).Select("Proceso_Nombre = '" & proceso & "'"))
+    End Sub
 End Class

@@ -19,23 +19,18 @@ Public Class ExpressMas3Tests
         Return CInt(respuesta.Substring(3))
     End Function
 
-    ' Times are only updated by the job; the row per status comes from setup.
+    ' One time per company and status: inserted, updated, read and deleted.
     <Fact>
-    Public Sub Tiempo_SeActualizaYSeLee()
-        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
-        Dim ins As New TInsert(t.Conexion)
-        ins.Table = "Exp_Tiempo"
-        ins.Into("Emp_id", New TValue(19050))
-        ins.Into("Estatus_Id", New TValue("D"))
-        ins.Into("Tiempo_Nombre", New TValue("Despacho"))
-        ins.Execute()
-        t.Conexion.Close()
-
+    Public Sub Tiempo_IdaYVuelta()
         Dim llave = Token()
+        Call New WCFExpress().Exp_Tiempo_Delete(llave, 19050, "D")
+        Assert.Equal("", New WCFExpress().Exp_Tiempo_Insert(llave, New TRegTiempo With {.Emp_id = 19050, .Estatus_Id = "D", .Nombre = "Despacho", .Maximo = Today, .Cambio = Today, .Fec_Actializacion = Now}))
         Assert.Equal("", New WCFExpress().Exp_Tiempo_Update(llave, New TRegTiempo With {.Emp_id = 19050, .Estatus_Id = "D", .Nombre = "Despacho 19050", .Maximo = Today.AddMinutes(30), .Cambio = Today.AddMinutes(20), .Fec_Actializacion = Now}))
         Dim tiempo = New WCFExpress().Exp_Tiempo_ListKey(llave, 19050, "D")
         Assert.Equal("Despacho 19050", tiempo.Nombre)
         Assert.Equal(Today.AddMinutes(30), tiempo.Maximo)
+        Assert.Equal("", New WCFExpress().Exp_Tiempo_Delete(llave, 19050, "D"))
+        Assert.Null(New WCFExpress().Exp_Tiempo_ListKey(llave, 19050, "D"))
     End Sub
 
     <Fact>
