@@ -2117,7 +2117,7 @@ CREATE TABLE PV_Favoritos_Articulos (
     Articulo_Orden int NULL,
     Articulo_Fec_Actualizacion datetime NULL,
     Usuario_Id int NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TCategoriaFavoritos.vb:46
