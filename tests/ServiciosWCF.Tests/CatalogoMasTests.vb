@@ -234,21 +234,23 @@ Public Class CatalogoMasTests
             .CodigoInterno = "", .CodigoRespuesta = "", .Autorizacion = "", .ImpresionTicket = "", .Mensaje1 = "", .Mensaje2 = "", .Estado = "PE", .Fecha = Now, .Fecha_Respuesta = Now,
             .Servicio_Codigo_Externo = "", .Origen_Transaccion = "", .Fecha_Respuesta_Autorizador = Now}
         Assert.StartsWith("ID:", New WCFCatalogo().Autorizador_Servicio_Bitacora_Insert(llave, entrada))
-        Assert.Equal(1, Entradas(autorizadorId))
+        Assert.Equal(1, Filas("Autorizador_Servicio_Bitacora", "Emp_Id", Emp, "Autorizador_Id", autorizadorId).Rows.Count)
         Assert.Equal("", New WCFCatalogo().Autorizador_Servicio_Bitacora_Delete(llave, Emp, autorizadorId))
-        Assert.Equal(0, Entradas(autorizadorId))
+        Assert.Equal(0, Filas("Autorizador_Servicio_Bitacora", "Emp_Id", Emp, "Autorizador_Id", autorizadorId).Rows.Count)
     End Sub
 
-    Private Shared Function Entradas(pAutorizador_Id As Integer) As Integer
+    ' The rows of a table that match the column/value pairs.
+    Private Shared Function Filas(pTabla As String, ParamArray pFiltro() As Object) As System.Data.DataTable
         Dim t As New WELVAVEX.AccesoDatos.TTransaction(New WELVAVEX.AccesoDatos.Acceso_MSSQLServer(RegistroMaestro.Cadena, WELVAVEX.AccesoDatos.TipoBaseDatos.MSSQL))
         Dim q As New WELVAVEX.AccesoDatos.TQuery(t.Conexion)
-        q.Selected(New WELVAVEX.AccesoDatos.TField("A", "Bitacora_Referencia"))
-        q.From(New WELVAVEX.AccesoDatos.TFrom("Autorizador_Servicio_Bitacora", "A", True))
-        q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Emp))
-        q.Where(New WELVAVEX.AccesoDatos.TField("A", "Autorizador_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pAutorizador_Id))
+        q.Selected(New WELVAVEX.AccesoDatos.TField("A", "*"))
+        q.From(New WELVAVEX.AccesoDatos.TFrom(pTabla, "A", True))
+        For i = 0 To pFiltro.Length - 1 Step 2
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", pFiltro(i)), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pFiltro(i + 1)))
+        Next
         Assert.True(q.Open, q.MSG_Error)
         t.Conexion.Close()
-        Return q.RowCount
+        Return q.Data
     End Function
 
     ' External-service update log: the company's entries are listed.
@@ -259,5 +261,35 @@ Public Class CatalogoMasTests
         Assert.Equal("", New WCFCatalogo().ServicioExternoBitacoraActualizacion_Insert(llave, New TRegServicioExternoBitacoraActualizacion With {.Emp_Id = Emp, .Autorizador_Id = 1, .Servicio_Id = 1, .Proceso_Id = 1, .Proceso_Nombre = proceso, .Proceso_Estado = "OK", .Proceso_Mensaje = ""}))
         Dim lista = New WCFCatalogo().ServicioExternoBitacoraActualizacion_List(llave, New ParamFilter With {.Empresa = Emp})
         Assert.Single(lista.Tables(0).Select("Proceso_Nombre = '" & proceso & "'"))
+    End Sub
+
+    ' Customers: an observation rule of a customer and document type changes its action and group.
+    <Fact>
+    Public Sub TipoObservacionDeCliente_SeModifica()
+        Dim llave = Token()
+        Dim regla As New TRegClienteTipoObservacion With {.Emp_Id = Emp, .Cliente_Id = New Random().Next(1000, 1000000), .Tipo_Id = 1, .Cliente_Tipo_Obser_Tipo = "A", .GrupoObs_Id = 1}
+        Assert.Equal("", New WCFCatalogoAux().Cliente_TipoObservacion_Insert(llave, regla))
+        regla.Cliente_Tipo_Obser_Tipo = "B"
+        regla.GrupoObs_Id = 2
+        Assert.Equal("", New WCFCatalogoAux().Cliente_TipoObservacion_Update(llave, regla))
+        Dim leida = New WCFCatalogoAux().Cliente_TipoObservacion_ListKey(llave, Emp, regla.Cliente_Id, 1)
+        Assert.Equal("B", leida.Cliente_Tipo_Obser_Tipo)
+        Assert.Equal(2, leida.GrupoObs_Id)
+    End Sub
+
+    ' Loyalty: the programs a customer is given are saved (restamped for the stores).
+    <Fact>
+    Public Sub ProgramasDeCliente_SeGuardan()
+        Dim llave = Token()
+        Dim planId = Id(New WCFCatalogoAux().Cliente_Frecuente_Insert(llave, New TRegClienteFrecuente With {.Emp_Id = Emp, .Nombre = "Plan 7015", .Fecha_Inicial = Today, .Fecha_Final = Today.AddYears(1)}))
+        Threading.Thread.Sleep(1100)
+        Dim ahora = Now
+        Dim desde = ahora.AddTicks(-(ahora.Ticks Mod TimeSpan.TicksPerSecond))
+        Dim programas As New System.Data.DataSet
+        programas.Tables.Add().Columns.Add("EmpId", GetType(Integer))
+        programas.Tables(0).Columns.Add("CFId", GetType(Integer))
+        programas.Tables(0).Rows.Add(Emp, planId)
+        Assert.Equal("", New WCFCatalogoAux().Cliente_AsociarCFCliente(llave, programas))
+        Assert.True(CDate(Filas("Cliente_Frecuente", "Emp_Id", Emp, "CF_Id", planId).Rows(0)("CF_Fec_Actualizacion")) >= desde)
     End Sub
 End Class
