@@ -80,6 +80,8 @@ namespace SmtpStandIn
                                 writer.WriteLine("250 OK");
                                 break;
                             case "DATA":
+                                // no recipient yet: a server refuses the message (RFC 5321, 3.3)
+                                if (to.Length == 0) { writer.WriteLine("503 5.5.1 Need RCPT (recipient)"); break; }
                                 writer.WriteLine("354 End data with <CR><LF>.<CR><LF>");
                                 Keep(from, to.ToString().Trim(), ReadData(reader));
                                 writer.WriteLine("250 OK kept");

@@ -229,6 +229,8 @@ static class Translator
             }
             else if (n > 0 && t[n].IsSym(".") && NextTok(t, n).IsSym(".") && tok.Kind == K.Word) { Remove(t, i, Next(t, n)); i--; }
             else if (tok.Is("isnull") && n > 0 && t[n].IsSym("(")) t[i] = Raw("sql_isnull");
+            // COLLATE Latin1_General_CI_AS: text columns already compare without case
+            else if (tok.Is("collate") && n > 0 && t[n].Kind == K.Word) { Remove(t, i, n); i--; }
             else if (tok.Is("information_schema") && n > 0 && t[n].IsSym(".")) t[i] = Raw("sql_information_schema");
             else if (tok.IsAny("dateadd", "datepart", "datediff", "datename") && n > 0 && t[n].IsSym("("))
             {
@@ -373,6 +375,11 @@ static class Translator
             int p = Prev(t, i);
             if (p >= 0 && t[p].Is("as")) p = Prev(t, p);
             if (p >= 0 && t[p].Kind is K.Word or K.Quoted && !t[p].IsAny("from", "join", "on", "and", "or", "where")) { table = t[p].Text; break; }
+            // the table named with an alias in the FROM: the target is that reference's row (DELETE T FROM T A ...)
+            int a = Next(t, i);
+            if (a > 0 && t[a].Is("as")) a = Next(t, a);
+            if (p >= 0 && t[p].IsAny("from", "join") && a > 0 && t[a].Kind is K.Word or K.Quoted && !Reserved.Contains(t[a].Text))
+            { target = t[a].Text; break; }
         }
         string rest = Text(t, from + 1);
         t.RemoveRange(delete, t.Count - delete);
@@ -380,7 +387,7 @@ static class Translator
     }
 
     // UPDATE X SET X.c = ... FROM T X [INNER] JOIN B ON cond ... WHERE w: PostgreSQL names the target once, so it becomes
-    // UPDATE T AS X SET c = ... FROM B ... WHERE cond AND (w)
+    // UPDATE T AS X SET c = ... FROM B ... WHERE (cond) AND (w)
     static void UpdateFrom(List<Tok> t, int update)
     {
         int target = Next(t, update), set = Next(t, target);
@@ -402,26 +409,38 @@ static class Translator
         string tableName = t[table].Text, aliasName = aliased ? t[alias].Text : tableName;
         if (!name.Equals(aliasName, StringComparison.OrdinalIgnoreCase) && !name.Equals(tableName, StringComparison.OrdinalIgnoreCase)) return;
         int after = Next(t, end);
-        string condition = null;
         int removeTo;
         if (after < 0 || after == where) removeTo = (where < 0 ? t.Count : where) - 1;
         else if (t[after].IsSym(",")) removeTo = after;
         else if (t[after].Is("join") || t[after].Is("inner") && NextTok(t, after).Is("join"))
         {
             removeTo = t[after].Is("join") ? after : Next(t, after);
-            int on = -1, stop = where < 0 ? t.Count : where;
-            for (int i = removeTo, depth = 0; i < stop; i++)
+            // each inner join's ON goes to the WHERE (a join in PostgreSQL's FROM can't name the target); the later
+            // inner joins become CROSS JOINs
+            int stop = where < 0 ? t.Count : where;
+            var joins = new List<(int From, int Join, int On, int To)>();
+            for (int j = after; j >= 0;)
             {
-                if (t[i].IsSym("(")) depth++;
-                else if (t[i].IsSym(")")) depth--;
-                else if (depth == 0 && on < 0 && t[i].Is("on")) on = i;
-                else if (depth == 0 && on > 0 && t[i].IsAny("inner", "join", "left", "right", "full", "cross")) { stop = i; break; }
+                int join = t[j].Is("join") ? j : Next(t, j), on = -1, to = stop;
+                for (int i = join, depth = 0; i < stop; i++)
+                {
+                    if (t[i].IsSym("(")) depth++;
+                    else if (t[i].IsSym(")")) depth--;
+                    else if (depth == 0 && on < 0 && t[i].Is("on")) on = i;
+                    else if (depth == 0 && on > 0 && t[i].IsAny("inner", "join", "left", "right", "full", "cross")) { to = i; break; }
+                }
+                if (on < 0) return;
+                joins.Add((j, join, on, to));
+                j = to < stop && (t[to].Is("join") || t[to].Is("inner") && NextTok(t, to).Is("join")) ? to : -1;
             }
-            if (on < 0) return;
-            condition = Text(t, on + 1, stop);
-            if (where >= 0) { t.Add(Raw(")")); t.Insert(Next(t, where), Raw("(" + condition + ") AND (")); }
+            string condition = string.Join(" AND ", joins.Select(x => "(" + Text(t, x.On + 1, x.To) + ")"));
+            if (where >= 0) { t.Add(Raw(")")); t.Insert(Next(t, where), Raw(condition + " AND (")); }
             else t.Insert(stop, Raw(" WHERE " + condition + " "));
-            Remove(t, on, stop - 1);
+            for (int x = joins.Count - 1; x >= 0; x--)
+            {
+                Remove(t, joins[x].On, joins[x].To - 1);
+                if (x > 0) { Remove(t, joins[x].From, joins[x].Join); t.Insert(joins[x].From, Raw("CROSS JOIN")); }
+            }
         }
         else
         {

@@ -146,3 +146,5 @@ CREATE FUNCTION sql_format(double precision, text) RETURNS text LANGUAGE sql IMM
 CREATE FUNCTION sql_format(timestamp, text) RETURNS text LANGUAGE sql IMMUTABLE
   AS $$SELECT to_char($1, replace(replace(replace(replace(replace(replace(replace(replace($2, 'yyyy', 'YYYY'), 'yy', 'YY'),
     'dd', 'DD'), 'HH', 'HH24'), 'hh', 'HH12'), 'mm', 'MI'), 'ss', 'SS'), 'tt', 'AM'))$$;
+-- QUOTENAME(name): the name in brackets, a ] doubled
+CREATE FUNCTION quotename(text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT ''['' || replace($1, '']'', '']]'') || '']''';

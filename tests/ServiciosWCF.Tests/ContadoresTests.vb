@@ -42,15 +42,16 @@ Public Class ContadoresTests
         Assert.Equal("Vendedor 33", Escalar("Select Vendedor_Nombre_Completo From Vendedor Where Emp_Id = @p0 And Vendedor_Id = @p1", Emp, CInt(segundo.Substring(3))))
     End Sub
     ' A user's new branches (an "Emp,Suc|" list read through FN_Tabla_Sucursal) drop its salesperson's other branches
-    ' and add the new ones; the dropped link is logged in Bit_Tabla_Borrar.
+    ' and add the new ones; the dropped link is logged in Bit_Tabla_Borrar. The kept link and other salespeople's stay.
     <Fact>
     Public Sub Localizaciones_DelUsuario_AjustanLasDeSuVendedor()
-        Const Usuario As Integer = 3301, Vendedor As Integer = 3301
-        Escalar("Delete From Vendedor_x_Sucursal Where Vendedor_Id = @p0", Vendedor)
+        Const Usuario As Integer = 3301, Vendedor As Integer = 3301, Otro As Integer = 3302
+        Escalar("Delete From Vendedor_x_Sucursal Where Vendedor_Id In (@p0, @p1)", Vendedor, Otro)
         Escalar("Delete From Vendedor_x_Usuario Where Usuario_Id = @p0", Usuario)
         Escalar("Insert Into Vendedor_x_Usuario (Emp_Id, Usuario_Id, Vendedor_Id) Values (@p0, @p1, @p2)", Emp, Usuario, Vendedor)
-        Escalar("Insert Into Vendedor_x_Sucursal (Emp_Id, Suc_Id, Vendedor_Id) Values (@p0, 1, @p1), (@p0, 2, @p1)", Emp, Vendedor)
+        Escalar("Insert Into Vendedor_x_Sucursal (Emp_Id, Suc_Id, Vendedor_Id) Values (@p0, 1, @p1), (@p0, 2, @p1), (@p0, 2, @p2)", Emp, Vendedor, Otro)
         Dim vQuitado = CLng(Escalar("Select Consecutivo From Vendedor_x_Sucursal Where Vendedor_Id = @p0 And Suc_Id = 2", Vendedor))
+        Dim vQueda = CLng(Escalar("Select Consecutivo From Vendedor_x_Sucursal Where Vendedor_Id = @p0 And Suc_Id = 1", Vendedor))
         Dim vDatos As New DataSet
         Dim vSucursales = vDatos.Tables.Add("Sucursales")
         vSucursales.Columns.Add("Emp_Id", GetType(Integer))
@@ -61,5 +62,7 @@ Public Class ContadoresTests
         Assert.Equal(4, CInt(Escalar("Select Sum(Suc_Id) From Vendedor_x_Sucursal Where Vendedor_Id = @p0 And Suc_Id In (1, 3)", Vendedor)))
         Assert.Equal(2, CInt(Escalar("Select Count(*) From Vendedor_x_Sucursal Where Vendedor_Id = @p0", Vendedor)))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From Bit_Tabla_Borrar Where Tabla_Nombre = 'Vendedor_x_Sucursal' And Consecutivo = @p0", vQuitado)))
+        Assert.Equal(vQueda, CLng(Escalar("Select Consecutivo From Vendedor_x_Sucursal Where Vendedor_Id = @p0 And Suc_Id = 1", Vendedor)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Vendedor_x_Sucursal Where Vendedor_Id = @p0", Otro)))
     End Sub
 End Class

@@ -152,6 +152,10 @@ Public Class SincronizacionTests
             Dim vCorreo As New TRegEmail With {.From = "caja@example.com", ._To = "tienda@example.com", .Subject = "Cierre 15004", .Body = "Cierre de caja"}
             Assert.Equal("", New WCFComunicacion().Email_Send(Token(), vCorreo))
             Assert.Contains("Subject: Cierre 15004", File.ReadAllText(Assert.Single(Directory.GetFiles(vCarpeta, "*.eml"))))
+            ' A message with no recipient: the server refuses it and the caller gets the error.
+            vCorreo._To = ""
+            Assert.NotEqual("", New WCFComunicacion().Email_Send(Token(), vCorreo))
+            Assert.Single(Directory.GetFiles(vCarpeta, "*.eml"))
         Finally
             vServidor.Stop()
         End Try

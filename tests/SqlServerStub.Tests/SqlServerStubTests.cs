@@ -309,6 +309,32 @@ namespace SqlServerStub.Tests
                 Assert.Equal(2, Select(connection, "EXEC dbo.Stub_Copiar").Rows[0]["N"]);
             }
         }
+        // DELETE T FROM T A LEFT JOIN ...: only the rows of A that qualify; UPDATE ... FROM T A JOIN B ON ... JOIN C ON ...:
+        // every join's ON holds; QUOTENAME in a dynamic DROP TABLE; COLLATE <name> in a statement
+        [Fact]
+        public void JoinedDeleteAndUpdateQuoteNameAndCollate()
+        {
+            using (var connection = Open())
+            {
+                CreateTable(connection, "Stub_Unidos");
+                CreateTable(connection, "Stub_Unidos_Otra");
+                Run(connection, "Insert Into Stub_Unidos (Nombre, Activo, Nivel) Values ('a', 1, 1), ('b', 1, 1), ('c', 1, 2)");
+                Run(connection, "Insert Into Stub_Unidos_Otra (Nombre, Activo, Monto) Values ('a', 1, 5), ('c', 0, 7)");
+                Run(connection, "Delete dbo.Stub_Unidos From Stub_Unidos A Left Join Stub_Unidos_Otra B On B.Nombre = A.Nombre Where A.Nivel = 1 And B.Id Is Null");
+                Run(connection, "Update Stub_Unidos Set Monto = B.Monto + C.Monto From Stub_Unidos T Inner Join Stub_Unidos_Otra B On B.Nombre = T.Nombre " +
+                    "Inner Join Stub_Unidos_Otra C On C.Activo = T.Activo Where T.Nivel = 1");
+                var rows = Select(connection, "Select Nombre, Monto From Stub_Unidos A Where A.Nombre COLLATE Latin1_General_CI_AS <> 'B' Order By Nombre");
+                Assert.Equal(new object[] { "a", 10m, "c", DBNull.Value }, new[] { rows.Rows[0][0], rows.Rows[0][1], rows.Rows[1][0], rows.Rows[1][1] });
+                Assert.Equal(2, Select(connection, "Select Count(*) From Stub_Unidos").Rows[0][0]);
+                using (var command = new SqlCommand("If Exists(Select 1 From sys.objects Where Name = @Tabla) Begin Declare @Sql NVarchar(300) = N'Drop Table ' + QuoteName(@Tabla); Exec(@Sql) End", connection))
+                {
+                    command.Parameters.AddWithValue("@Tabla", "Stub_Unidos_Otra");
+                    command.ExecuteNonQuery();
+                }
+                Assert.Equal(0, Select(connection, "Select Count(*) From sys.objects Where Name = 'Stub_Unidos_Otra'").Rows[0][0]);
+            }
+        }
+
         // The reports' forms: 'Name' aliases without AS, FORMAT, STUFF over FOR XML PATH(''), ISNULL of two literals,
         // a text column IN a list of numbers, LIKE on a bigint, and UPDATE X SET ... FROM T X JOIN ...
         [Fact]
