@@ -425,7 +425,7 @@ CREATE TABLE Exp_Orden_Pago_Par (
 GO
 -- 015_WELVAVEXControlBussness/src/TSincronizacion.vb:928
 CREATE TABLE Monedero_Bitacora_Acum (
-    Terminal_Id int NULL,
+    Terminal_Id varchar(100) NULL,
     Bitacora_Fecha_Aplicacion datetime NULL,
     Bitacora_Estado int NULL,
     Bitacora_Num_Intentos varchar(255) NULL,

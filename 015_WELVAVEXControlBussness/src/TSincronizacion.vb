@@ -197,7 +197,7 @@ Public Class TSincronizacion
                                 Throw New Exception("Problemas al obetener el identificador de la terminal en el proceso de acumulación de monedero.")
                             End If
                             If IsNothing(.Col) = False Then
-                                lTerminal_id = .Col.Terminal
+                                lTerminal_id = .Col.Host
                             End If
                         End With
                     End If
@@ -205,7 +205,7 @@ Public Class TSincronizacion
                     If pUrlApiPlanLealtad <> "" Then
                         ' This is the test that loaded lcatcaja, minus _Hay_Cupon, so lcatcaja
                         ' is always loaded when it passes. The lTerminal_id check below also
-                        ' guarantees lcatcaja.Col is set before its Terminal is read.
+                        ' guarantees lcatcaja.Col is set before its Host is read.
                         ' Coupon-only sales skip this block, and the whole block is skipped
                         ' when pUrlApiPlanLealtad is empty.
                         If ((pDatos.Tables("Encabezado").Rows(0).Item("MonederoTarj_id") <> "" And pDatos.Tables("Encabezado").Rows(0).Item("MonederoTarj_id") <> "0") Or
@@ -213,14 +213,14 @@ Public Class TSincronizacion
                             If lTerminal_id <> "" Then
                                 Dim lLealtad As New WELVAVEX.ControlBussness.TLealtad(pUrlApiPlanLealtad, pConexion)
                                 If lLealtad.Monedero_Acumular(pDatos, lTerminal_id, False) = True Then
-                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lFact.Col.Emp_Id, lFact.Col.TipoDoc_id, lFact.Col.Suc_Id, lFact.Col.Caja_Id, lFact.Col.Factura_Id, lcatcaja.Col.Terminal, True, lLealtad.Resultado_Acumulacion.Monto_Acumular) = False Then
+                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lFact.Col.Emp_Id, lFact.Col.TipoDoc_id, lFact.Col.Suc_Id, lFact.Col.Caja_Id, lFact.Col.Factura_Id, lcatcaja.Col.Host, True, lLealtad.Resultado_Acumulacion.Monto_Acumular) = False Then
                                         Throw New Exception(lLealtad.Resultado_Acumulacion.Mensaje_Error)
                                     End If
                                 Else
                                     ' An API failure is recorded as Bitacora_Estado 2 and is
                                     ' not raised, so the caller sees an empty message for an
                                     ' invoice that is already inserted.
-                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lFact.Col.Emp_Id, lFact.Col.TipoDoc_id, lFact.Col.Suc_Id, lFact.Col.Caja_Id, lFact.Col.Factura_Id, lcatcaja.Col.Terminal, False, 0) = False Then
+                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lFact.Col.Emp_Id, lFact.Col.TipoDoc_id, lFact.Col.Suc_Id, lFact.Col.Caja_Id, lFact.Col.Factura_Id, lcatcaja.Col.Host, False, 0) = False Then
                                         Throw New Exception(lLealtad.Resultado_Acumulacion.Mensaje_Error)
                                     End If
                                     'No se levanta ningun mensaje, al no tener conexión con la API de Planlealtad no podemos finalizar la aplicación de la acumulación,
@@ -449,17 +449,17 @@ Public Class TSincronizacion
                                 Throw New Exception("Problemas al obetener el identificador de la terminal en el proceso de acumulación de monedero.")
                             End If
                             If IsNothing(.Col) = False Then
-                                lTerminal_id = .Col.Terminal
+                                lTerminal_id = .Col.Host
                             End If
                             If lTerminal_id <> "" Then
                                 Dim lLealtad As New WELVAVEX.ControlBussness.TLealtad(pUrlApiPlanLealtad, pConexion)
                                 'Se envia el parametro IsCupon como falso,por que en la devolucion de cupones se abonan en la tabla de CuponesGenerados en la transaccion y no se maneja en el monedero
                                 If lLealtad.Monedero_Acumular(pDatos, lTerminal_id, False) = True Then
-                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lDev.Col.Emp_Id, lDev.Col.TipoDoc_id, lDev.Col.Suc_Id, lDev.Col.Caja_Id, lDev.Col.Factura_Id, lcatcaja.Col.Terminal, True, lLealtad.Resultado_Acumulacion.Monto_Acumular) = False Then
+                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lDev.Col.Emp_Id, lDev.Col.TipoDoc_id, lDev.Col.Suc_Id, lDev.Col.Caja_Id, lDev.Col.Factura_Id, lcatcaja.Col.Host, True, lLealtad.Resultado_Acumulacion.Monto_Acumular) = False Then
                                         Throw New Exception(lLealtad.Resultado_Acumulacion.Mensaje_Error)
                                     End If
                                 Else
-                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lDev.Col.Emp_Id, lDev.Col.TipoDoc_id, lDev.Col.Suc_Id, lDev.Col.Caja_Id, lDev.Col.Factura_Id, lcatcaja.Col.Terminal, False, 0) = False Then
+                                    If Actualizar_Estado_Bitacora_Monedero_Acum(lDev.Col.Emp_Id, lDev.Col.TipoDoc_id, lDev.Col.Suc_Id, lDev.Col.Caja_Id, lDev.Col.Factura_Id, lcatcaja.Col.Host, False, 0) = False Then
                                         Throw New Exception(lLealtad.Resultado_Acumulacion.Mensaje_Error)
                                     End If
                                 End If
