@@ -167,6 +167,11 @@ Public Class TParametrosEmpresa
     Const pg_ImpresoraFiscal_Notas_Encabezado2 As String = "ImpresoraFiscal_Notas_Encabezado2"
     Const pg_ImpresoraFiscal_Notas_Pie1 As String = "ImpresoraFiscal_Notas_Pie1"
     Const pg_ImpresoraFiscal_Notas_Pie2 As String = "ImpresoraFiscal_Notas_Pie2"
+    Const pg_URL_WA As String = "URL_WA"
+    Const pg_Token_WA As String = "Token_WA"
+    Const pg_WV_Server_WA As String = "WV_Server_WA"
+    Const pg_Tipo_Campana_WA As String = "Tipo_Campana_WA"
+    Const pg_Id_Campana_WA As String = "Id_Campana_WA"
 #End Region
 
     Sub New(ByVal pConexion As Datos.Acceso_Generico)
@@ -447,6 +452,11 @@ Public Class TParametrosEmpresa
             Save(Q1, pg_ImpresoraFiscal_Notas_Encabezado2, _Param.ImpresoraFiscal_Notas_Encabezado2)
             Save(Q1, pg_ImpresoraFiscal_Notas_Pie1, _Param.ImpresoraFiscal_Notas_Pie1)
             Save(Q1, pg_ImpresoraFiscal_Notas_Pie2, _Param.ImpresoraFiscal_Notas_Pie2)
+            Save(Q1, pg_URL_WA, _Param.URL_WA)
+            Save(Q1, pg_Token_WA, _Param.Token_WA)
+            Save(Q1, pg_WV_Server_WA, _Param.WV_Server_WA)
+            Save(Q1, pg_Tipo_Campana_WA, _Param.Tipo_Campana_WA)
+            Save(Q1, pg_Id_Campana_WA, _Param.Id_Campana_WA)
 
             _Transaccion.Commit()
 
@@ -1031,6 +1041,16 @@ Public Class TParametrosEmpresa
                         _Param.ImpresoraFiscal_Notas_Pie1 = row("Parametro_Valor")
                     Case pg_ImpresoraFiscal_Notas_Pie2
                         _Param.ImpresoraFiscal_Notas_Pie2 = row("Parametro_Valor")
+                    Case pg_URL_WA
+                        _Param.URL_WA = row("Parametro_Valor")
+                    Case pg_Token_WA
+                        _Param.Token_WA = row("Parametro_Valor")
+                    Case pg_WV_Server_WA
+                        _Param.WV_Server_WA = row("Parametro_Valor")
+                    Case pg_Tipo_Campana_WA
+                        _Param.Tipo_Campana_WA = row("Parametro_Valor")
+                    Case pg_Id_Campana_WA
+                        _Param.Id_Campana_WA = row("Parametro_Valor")
 
                 End Select
             Next

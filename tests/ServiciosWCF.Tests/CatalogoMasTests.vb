@@ -86,10 +86,12 @@ Public Class CatalogoMasTests
             texto.SetValue(parametros, "")
         Next
         parametros.Dias_PVD = 45
+        parametros.WV_Server_WA = "wv-7015"
         parametros.Moneda_Local = monedaId
         Assert.Equal("", New WCFCatalogo().Parametro_Empresa_Save(llave, parametros))
         Dim leidos = New WCFCatalogo().Parametro_Empresa_List(llave, Emp)
         Assert.Equal(45, leidos.Dias_PVD)
+        Assert.Equal("wv-7015", leidos.WV_Server_WA)
         Assert.Equal(2, leidos.Formato_Pais)
         Assert.True(New WCFCatalogoAux().Moneda_ListKey(llave, Emp, monedaId).Local)
     End Sub
