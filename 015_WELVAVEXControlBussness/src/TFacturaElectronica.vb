@@ -14,7 +14,16 @@ Public Class TFacturaElectronica
 
         Try
             Dim x_Factura_Electronica As New WELVAVEX.FacturacionElectronica.TFacturaElectronica(_Transaccion.Conexion)
-            x_Factura_Electronica.Procesa_Cola_Contingencia()
+            ' 021 processes the queue of one company (Emp_Id): each company with queued documents in turn.
+            Dim x_Empresas As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
+            x_Empresas.Distinct = True
+            x_Empresas.Selected(New WELVAVEX.AccesoDatos.TField("Emp_Id"))
+            x_Empresas.From(New WELVAVEX.AccesoDatos.TFrom("FE_Cola_Contingencia", True))
+            If Not x_Empresas.Open Then Throw New Exception(x_Empresas.MSG_Error)
+            For Each x_Empresa As DataRow In x_Empresas.Data.Rows
+                x_Factura_Electronica.Emp_Id = x_Empresa("Emp_Id")
+                x_Factura_Electronica.Procesa_Cola_Contingencia()
+            Next
 
         Catch ex As Exception
             xResult = False

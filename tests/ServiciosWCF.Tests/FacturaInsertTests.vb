@@ -45,7 +45,7 @@ Public Class FacturaInsertTests
 
     ' A cash sale of one line (2 x 50 + 13 tax = 113, paid in cash) as the point of sale sends it,
     ' for company pEmp, invoice pFactura and till closing pCierre.
-    Private Shared Function Venta(pEmp As Integer, pFactura As Long, pCierre As Integer) As DataSet
+    Friend Shared Function Venta(pEmp As Integer, pFactura As Long, pCierre As Integer) As DataSet
         Dim vLlave As Object() = {"Emp_Id", pEmp, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", pFactura}
         Dim vFecha As New Date(2031, 7, 1)
         Dim vDatos As New DataSet()

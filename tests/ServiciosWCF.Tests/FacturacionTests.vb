@@ -130,14 +130,14 @@ Public Class FacturacionTests
 
     <Fact>
     Public Sub ColaDeContingencia_SinServicio_CuentaElIntento()
-        ' 015 processes the queue of company 0 (the façade never sets Emp_Id); the company has no
-        ' e-invoicing service URL, so the row stays queued with one attempt more.
-        Escalar("Delete From FE_Cola_Contingencia Where Emp_Id = 0 And Factura_Id = 15003")
+        ' 015 processes the queue of every company that has one; this company has no branch, so the
+        ' row stays queued with one attempt more.
+        Escalar("Delete From FE_Cola_Contingencia Where Emp_Id = 15003 And Factura_Id = 15003")
         Escalar("Insert Into FE_Cola_Contingencia (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Cola_Origen, Cola_Intento, Cola_Fecha, Cola_MSG_ERROR, Cola_Ultima_Envio) " &
-                "Values (0, 1, 1, 3, 15003, 'PV', 0, '2031-03-15', '', '2031-03-15')")
+                "Values (15003, 1, 1, 3, 15003, 'PV', 0, '2031-03-15', '', '2031-03-15')")
 
         Assert.False(New WELVAVEX.ControlBussness.TFacturaElectronica().Procesa_Cola_Contingencia())
-        Assert.Equal(1, CInt(Escalar("Select Cola_Intento From FE_Cola_Contingencia Where Emp_Id = 0 And Factura_Id = 15003")))
-        Assert.NotEqual("", CStr(Escalar("Select Cola_MSG_ERROR From FE_Cola_Contingencia Where Emp_Id = 0 And Factura_Id = 15003")))
+        Assert.Equal(1, CInt(Escalar("Select Cola_Intento From FE_Cola_Contingencia Where Emp_Id = 15003 And Factura_Id = 15003")))
+        Assert.NotEqual("", CStr(Escalar("Select Cola_MSG_ERROR From FE_Cola_Contingencia Where Emp_Id = 15003 And Factura_Id = 15003")))
     End Sub
 End Class

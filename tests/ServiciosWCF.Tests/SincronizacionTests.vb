@@ -6,7 +6,7 @@ Imports ServiciosWCF
 
 ''' <summary>
 ''' The synchronisation, communication and error services reach the façade's SincronizaAdmin,
-''' Punto_Venta, Comunicacion, ERP and INVENTARIOS systems: this fixture adds their registry keys
+''' Punto_Venta, Comunicacion, ERP, INVENTARIOS and Otros systems: this fixture adds their registry keys
 ''' beside Maestro's, as the site's start.sh writes them.
 ''' </summary>
 Public Class RegistroSincronizacion
@@ -14,7 +14,7 @@ Public Class RegistroSincronizacion
 
     Public Sub New()
         Dim carpeta = Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")
-        For Each vSistema In {"sincronizaadmin", "punto_venta", "comunicacion", "erp", "inventarios"}
+        For Each vSistema In {"sincronizaadmin", "punto_venta", "comunicacion", "erp", "inventarios", "otros"}
             Dim llave = Path.Combine(carpeta, "LocalMachine", "software", "cyvodor", "config", vSistema)
             Directory.CreateDirectory(llave)
             File.WriteAllText(Path.Combine(llave, "values.xml"),
@@ -174,5 +174,49 @@ Public Class SincronizacionTests
         Escalar("Delete From Msg_Mensaje Where Emp_Id = 15006")
         Assert.Equal("", New ManejoErrores().Msg_Message_Save(15006, 1, 2, 2, New Date(2026, 1, 2), "E15", "Sin conexion", "Sin conexion con el servidor"))
         Assert.Equal("Sin conexion con el servidor", CStr(Escalar("Select Mensaje_Descripcion_Full From Msg_Mensaje Where Emp_Id = 15006 And Mensaje_Codigo = 'E15'")))
+    End Sub
+
+    ' Sync of a sale paid with the loyalty e-wallet: the sale goes to the loyalty API with its till's
+    ' terminal (the till's host), and the card earns the plan's 5 % of the total. A till and customer of
+    ' the seeded company 7015 (its country format lets a till be made).
+    <Fact>
+    Public Sub SincrFactura_PagadaConMonedero_AcumulaEnLaTarjeta()
+        Dim vClave = CStr(GetType(WELVAVEX.PlanLealtad.TLealtad).GetField("Valor_Llave_AES", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing))
+        Dim vPuerto As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        vPuerto.Start()
+        Dim vUrl = "http://127.0.0.1:" & CType(vPuerto.LocalEndpoint, Net.IPEndPoint).Port
+        vPuerto.Stop()
+        Using vApi As New LealtadApi.LealtadApiServer(vClave)
+            vApi.AgregarPlan(7, 1, 5, "Monedero 5%")
+            vApi.Start(vUrl & "/")
+            Dim vCaja = CInt(New WCFCatalogoAux().Caja_Insert(Token(), New TRegCaja With {.Emp_Id = 7015, .Suc_Id = 1, .Nombre = "Caja monedero", .Host = "PC-7015"}).Substring(3))
+            Dim vCliente As New TRegCliente With {.Emp_Id = 7015, .Nombre = "Ana Monedero", .Tipo_Id = 1}
+            For Each vTexto In GetType(TRegCliente).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetIndexParameters().Length = 0 AndAlso p.GetValue(vCliente) Is Nothing)
+                vTexto.SetValue(vCliente, "")
+            Next
+            Dim vCliente_Id = CLng(New WCFCatalogoAux().Cliente_Insert(Token(), vCliente).Substring(3))
+            Dim vTarjeta = "70" & Date.Now.Ticks.ToString().Substring(8)
+            Dim vLealtad As New WELVAVEX.PlanLealtad.TLealtad()
+            Assert.Equal("", vLealtad.Activar_Tarjeta(vUrl & "/Api/Tarjeta/Activar_Tarjeta", "llave", 7015, 1, vCaja, 0, "PC-7015", "5", 7, 1, vTarjeta, False, "", 10).Msg_Error)
+
+            Dim vDatos = FacturaInsertTests.Venta(7015, 501L, 1)
+            For Each vTabla As DataTable In vDatos.Tables
+                vTabla.Rows(0)("Caja_Id") = vCaja
+            Next
+            vDatos.Tables("Encabezado").Rows(0)("Cliente_Id") = vCliente_Id
+            vDatos.Tables("Encabezado").Rows(0)("MonederoTarj_id") = vTarjeta
+            vDatos.Tables("Encabezado").Columns.Add("Preventa_Id", GetType(Integer))
+            vDatos.Tables("Encabezado").Rows(0)("Preventa_Id") = 0
+            vDatos.Tables("Detalle").Columns.Add("AcumMonedero", GetType(Integer))
+            vDatos.Tables("Detalle").Columns.Add("PorcMonedero", GetType(Double))
+            vDatos.Tables("Detalle").Rows(0)("AcumMonedero") = 1
+            vDatos.Tables("Detalle").Rows(0)("PorcMonedero") = 5.0
+            vDatos.Tables("FormaPago").Rows(0)("Tipo_Id") = 7
+            vDatos.Tables("FormaPago").Rows(0)("MonederoTarj_Id") = vTarjeta
+
+            Dim vRespuesta = New WCFSincLocalToServer().Sincr_Factura(Token(), vDatos, vUrl)
+            Assert.True(vRespuesta = "", vRespuesta)
+            Assert.Equal(15.65, vLealtad.Consulta_Tarjeta(vUrl & "/Api/Tarjeta/Consulta_Tarjeta", "llave", 7015, 1, vTarjeta, False, 0).Tarjeta_Disponible, 2)
+        End Using
     End Sub
 End Class
