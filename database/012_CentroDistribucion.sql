@@ -553,7 +553,7 @@ END
 GO
 
 -- TDespacho.Aplicar: the dispatch is applied; each article's dispatched quantity leaves the CEDI's
--- warehouse and goes into the branch's transit. Returns the credit notes (NC) held against the
+-- warehouse (which releases what the order committed there, Inv_Pedido_Aplicar) and goes into the branch's transit. Returns the credit notes (NC) held against the
 -- dispatch's lines, the rows the caller sends to electronic invoicing.
 CREATE PROCEDURE dbo.INV_Despacho_SubPed_Aplicar @Emp_Id int, @CEDI_Id int, @Suc_Id int, @Pedido_Id bigint, @SubPedido_Id bigint,
     @Usuario_Id int, @SubDoc_NC int, @Guid varchar(50)
@@ -575,6 +575,9 @@ BEGIN
     WHERE Emp_Id = @Emp_Id AND CEDI_Id = @CEDI_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND SubPedido_Id = @SubPedido_Id
     UPDATE Articulo_x_Bodega
     SET AxB_Existencia = ISNULL(AxB_Existencia, 0) - (SELECT SUM(D.Detalle_Cantidad_Auditada) FROM Inv_Despacho_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
+              AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id),
+        AxB_Comprometido = ISNULL(AxB_Comprometido, 0) - (SELECT SUM(D.Detalle_Cantidad_Pedida) FROM Inv_Despacho_Detalle D
             WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
               AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @CEDI_Id AND Bodega_Id = @Bodega

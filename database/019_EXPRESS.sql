@@ -500,7 +500,8 @@ GO
 -- row per stage (O order taken, D dispatch, F invoice, R route, T delivered) with when it entered and
 -- left the stage, how long it took, the stage's estimate (Exp_Tiempo) and the difference, plus the
 -- order's totals row (Estatus 'Totales') the monitor reads. Times and spans are datetimes counted
--- from 1900-01-01, as the readers take them; a stage not reached yet counts until now.
+-- from 1900-01-01, as the readers take them; a stage not reached yet (NULL, or 1900-01-01 as 019 TExpOrden
+-- writes it) counts until now.
 CREATE PROCEDURE dbo.Exp_Analiza_Tiempo_Ordenes_Par @Emp_Id int, @CC_Id int, @Orden_Id int
 AS
 BEGIN
@@ -517,9 +518,9 @@ BEGIN
     DECLARE @Terminada datetime
     SET @Base = '19000101'
     SET @Ahora = GETDATE()
-    SELECT @Suc_Id = A.Orden_Suc_Factura, @Orden = ISNULL(A.Orden_Inicio_Registro, A.Orden_Fec_Activar),
-           @Registro = ISNULL(A.Orden_Fin_Registro, A.Orden_Fec_Activar), @Despacho = A.Orden_Fec_Despacho,
-           @Factura = A.Orden_Fec_Factura, @Ruta = A.Orden_Fec_Ruta, @Terminada = A.Orden_Fec_Terminada
+    SELECT @Suc_Id = A.Orden_Suc_Factura, @Orden = ISNULL(NULLIF(A.Orden_Inicio_Registro, @Base), A.Orden_Fec_Activar),
+           @Registro = ISNULL(NULLIF(A.Orden_Fin_Registro, @Base), A.Orden_Fec_Activar), @Despacho = NULLIF(A.Orden_Fec_Despacho, @Base),
+           @Factura = NULLIF(A.Orden_Fec_Factura, @Base), @Ruta = NULLIF(A.Orden_Fec_Ruta, @Base), @Terminada = NULLIF(A.Orden_Fec_Terminada, @Base)
     FROM Exp_Orden_Encabezado_Par A
     WHERE A.Emp_Id = @Emp_Id AND A.CC_Id = @CC_Id AND A.Orden_Id = @Orden_Id
     IF @Orden IS NULL

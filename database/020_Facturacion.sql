@@ -2976,7 +2976,8 @@ CREATE TABLE EsquemaEmail_ParametroSQL (
 GO
 
 -- Till closing (TOperacionCaja.CerrarCaja): totals the till's documents and withdrawals of the closing into its
--- Caja_Cierre row (the X report, TOperacionCaja.ListKey) and marks it closed; Cierre_Z_id 0 = not yet in a Z closing.
+-- Caja_Cierre row (the X report, TOperacionCaja.ListKey) and marks it closed; Cierre_Z_id 0 = not yet in a Z closing
+-- (a closing closed again keeps its Z).
 -- Sales are the cash and credit invoices (TipoDoc 1 and 4) of Ticket_Encabezado, returns its TipoDoc 3 documents.
 CREATE PROCEDURE dbo.PV_Cerrar_Caja @Emp_id int, @Suc_id int, @Caja_id int, @Operacion_id int, @Cierre_id int,
     @Deposito varchar(50), @Fecha_Cierre datetime
@@ -2986,8 +2987,8 @@ BEGIN
     DECLARE @Articulos float, @Exento float, @Gravado float, @Descuento float, @Impuesto float, @Redondeo float
     DECLARE @Subtotal float, @Total float, @Efectivo float, @Tarjeta float, @Cheque float, @Cupon float
     DECLARE @Monedero float, @NotaCredito float, @Puntos float, @CoPago float, @Creditos float
-    DECLARE @Inicial int, @Final int, @No_Contados int, @No_Creditos int, @Devoluciones float, @No_Devoluciones int
-    SELECT @Articulos = ISNULL(SUM(Factura_Articulos), 0), @Exento = ISNULL(SUM(Factura_Exento), 0),
+    DECLARE @Inicial int, @Final int, @No_Contados int, @No_Creditos int, @Devoluciones float, @No_Devoluciones int, @Costo float
+    SELECT @Articulos = ISNULL(SUM(Factura_Articulos), 0), @Costo = ISNULL(SUM(Factura_Costo), 0), @Exento = ISNULL(SUM(Factura_Exento), 0),
            @Gravado = ISNULL(SUM(Factura_Gravado), 0), @Descuento = ISNULL(SUM(Factura_Descuento), 0),
            @Impuesto = ISNULL(SUM(Factura_Impuesto), 0), @Redondeo = ISNULL(SUM(Factura_Redondeo), 0),
            @Subtotal = ISNULL(SUM(Factura_Subtotal), 0), @Total = ISNULL(SUM(Factura_Total), 0),
@@ -3007,8 +3008,8 @@ BEGIN
      WHERE Emp_Id = @Emp_id AND Suc_Id = @Suc_id AND Caja_Id = @Caja_id AND Cierre_id = @Cierre_id AND TipoDoc_id = 3
     UPDATE Caja_Cierre
        SET Cierre_Estado = 'CLOSE', Cierre_Fecha_Cierre = @Fecha_Cierre, Cierre_Deposito = @Deposito,
-           Operacion_id = @Operacion_id, Cierre_Z_id = 0,
-           Cierre_Articulos = @Articulos, Cierre_Exento = @Exento, Cierre_Gravado = @Gravado, Cierre_Subtotal = @Subtotal,
+           Operacion_id = @Operacion_id, Cierre_Z_id = ISNULL(Cierre_Z_id, 0),
+           Cierre_Articulos = @Articulos, Cierre_Costo = @Costo, Cierre_Exento = @Exento, Cierre_Gravado = @Gravado, Cierre_Subtotal = @Subtotal,
            Cierre_Descuento = @Descuento, Cierre_Impuesto = @Impuesto, Cierre_Redondeo = @Redondeo,
            Cierre_Total_Sin_Redondeo = @Total - @Redondeo, Cierre_Total = @Total,
            Cierre_FP_Efectivo = @Efectivo, Cierre_FP_Tarjeta = @Tarjeta, Cierre_FP_Cheque = @Cheque,

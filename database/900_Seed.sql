@@ -6,7 +6,7 @@
 -- EncriptarAES(password) (004 TSegUsuario.16.vb, TSegUsuario.EncriptarAES, used by
 -- Insertar_Usuario and by VerificarClave when Usuario_Password_AES = 1), as the built assembly
 -- returns it.
-INSERT INTO Empresa (Emp_Id, Emp_Nombre) VALUES (1, 'Empresa 1')
+INSERT INTO Empresa (Emp_Id, Emp_Nombre, Calendario_Id) VALUES (1, 'Empresa 1', 0)
 GO
 INSERT INTO Cadena (Emp_Id, Cadena_Id, Cadena_Nombre) VALUES (1, 1, 'Cadena 1')
 GO
@@ -20,8 +20,32 @@ INSERT INTO Zona (Emp_Id, Zona_Id, Zona_Nombre) VALUES (1, 1, 'Zona 1')
 GO
 INSERT INTO Tipo_Sucursal (Emp_Id, TipoSucursal_Id, TipoSucursal_Nombre) VALUES (1, 1, 'Tienda')
 GO
-INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_Direccion, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi)
-VALUES (1, 1, 'Sucursal 1', 'Centro', 1, 1, 1, 1, 1, 1, 1, 0)
+-- Branch 1 holds every column Sucursal_Insert (011 TSucursal) writes, with the values of a reset TRegSucursal.
+INSERT INTO Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_Direccion, Cadena_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Zona_Id, TipoSucursal_Id, Suc_Activo, Suc_Cedi,
+    Calendario_Id, Suc_Direccion_FE, Suc_Email, Suc_Fax, Suc_Telefono, Suc_Porcentaje_A, Suc_Porcentaje_B, Suc_Porcentaje_C, Suc_administrador,
+    Suc_Mts2, Suc_Cantidad_Personal, Suc_Tipo, Suc_Proforma, Suc_Fec_Apertura, Suc_Fec_Actualizacion, Suc_Regimen_Nombre, Suc_Regimen_Telefono,
+    Suc_Regimen_Fax, Suc_Regimen_email, Suc_Regimen_Cedula_Juridica, Suc_Regimen_Razon_Social, Suc_Regimen_Direccion, Suc_GLN, Suc_Express_Reparto,
+    Suc_Express_Factura_Domicilio, Suc_Ecommerce, Suc_Eco_Venta_Multiple_Suc, Suc_Eco_EntregaDomicilio, Suc_Eco_RecogerTienda, Suc_Eco_TipoMenu,
+    Suc_Eco_Etiqueta, Suc_Horario)
+VALUES (1, 1, 'Sucursal 1', 'Centro', 1, 1, 1, 1, 1, 1, 1, 0,
+    0, '', '', '', '', 85, 15, 5, '',
+    0, 0, 0, 0, '1900-01-01', '2024-01-01', '', '',
+    '', '', '', '', '', '', 0,
+    0, 0, 0, 0, 0, 0,
+    '', '')
+GO
+-- Company 1's and branch 1's parameters: its country format (0, Costa Rica, as Parametro_Seguridad's Pais), and
+-- those their Load (003 TParametrosEmpresa, TParametrosSucursal) takes only from a row, empty or 0.
+INSERT INTO Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor, Parametro_Fec_Actualizacion) VALUES
+(1, 'Formato_Pais', '0', '2024-01-01'), (1, 'Ticket5_Pie', '', '2024-01-01'), (1, 'Actualizador_Ruta', '', '2024-01-01'),
+(1, 'Actualizador_Usuario', '', '2024-01-01'), (1, 'Actualizador_Password', '', '2024-01-01')
+GO
+INSERT INTO Parametro_Sucursal (Emp_Id, Suc_Id, Parametro_Nombre, Parametro_Valor, Parametro_Fec_Actualizacion) VALUES
+(1, 1, 'Ticket5_Pie', '', '2024-01-01'), (1, 1, 'Latitud', '0', '2024-01-01'), (1, 1, 'Longitud', '0', '2024-01-01'),
+(1, 1, 'Monto_Maximo_Acumulado', '0', '2024-01-01')
+GO
+-- The invoice sub-document of company 1's tills when the branch does not issue e-invoices (type NA, below).
+INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica) VALUES (1, 1, 'Factura', 1, 'NA', 0)
 GO
 INSERT INTO Seg_Rol (Rol_Id, Rol_Nombre, Rol_Padre, Rol_Nivel, Rol_Porc_Cambio_Precio, Rol_Ver_Todas_Sucursal_Rep, Usuario_Id_Crea, Usuario_Id_Actualiza, Rol_Fec_Creacion, Rol_Fec_Actualizacion)
 VALUES (1, 'Administrador', 0, 0, 0, 1, 1, 1, '2024-01-01', '2024-01-01')

@@ -43,22 +43,24 @@ Public Class FacturaInsertTests
         Return vTabla
     End Function
 
-    ' A cash sale of one line (2 x 50 + 13 tax = 113, paid in cash) as the point of sale sends it,
+    ' A cash sale of one line (2 x 50 + 13 tax = 113, paid in cash, cost 60) as the point of sale sends it,
     ' for company pEmp, invoice pFactura and till closing pCierre.
     Private Shared Function Venta(pEmp As Integer, pFactura As Long, pCierre As Integer) As DataSet
         Dim vLlave As Object() = {"Emp_Id", pEmp, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", pFactura}
         Dim vFecha As New Date(2031, 7, 1)
         Dim vDatos As New DataSet()
-        vDatos.Tables.Add(Tabla("Encabezado", "SubDoc_id Cliente_Plazo Cliente_Precio Afiliado_Id Operacion_id Vendedor_Id Puntos Costo Costo_Dolar " &
+        vDatos.Tables.Add(Tabla("Encabezado", "SubDoc_id Cliente_Plazo Cliente_Precio Afiliado_Id Operacion_id Vendedor_Id Puntos Costo_Dolar " &
             "Exento Exento_Bruto Gravado_Bruto Servicios Descuento Redondeo Gasto Total_Sin_Redondeo Porcentaje_Descuento_Global OnLine FP_Tarjeta " &
             "FP_Cheque FP_Monedero FP_NotaCredito FP_Puntos FP_CoPago FP_Cupon FP_Apartado Apartado_Id Factura_Cedi PreFactura_id Factura_Cambio_Efectivo " &
-            "Factura_Numero Resolucion_Doc_Inicio Resolucion_Doc_Final Descuento_FP Descuento_Tarjeta_FP Factura_Num_Contingencia Saldo",
+            "Factura_Numero Resolucion_Doc_Inicio Resolucion_Doc_Final Descuento_FP Descuento_Tarjeta_FP Factura_Num_Contingencia Saldo " &
+            "Descuento_Gravado Descuento_Exento Factura_Clase Marca_Comercial_Id Porc_Retencion Monto_Retencion Porc_Percepcion Monto_Percepcion Nivel1_Id Nivel2_Id Tipo_Identificacion",
             "Factura_Cliente_Telefono Cliente_Direccion Cliente_Cedula Cliente_DUI Afiliado Afiliado_CodigoInterno Afiliado_Parentesco Usuario Vendedor " &
             "Nota_Pie Nota_Encabezado Cliente_Telefono Cliente_Registro CF_Tarjeta_Id Unidad_Simbolo Serie_id Resolucion_id Resolucion_Tipo_Comprobante_FE " &
-            "Identificacion_Id Identificacion_Nombre Identificacion_Direccion Identificacion_Correo Factura_Numero_CAI MonederoTarj_id",
+            "Identificacion_Id Identificacion_Nombre Identificacion_Direccion Identificacion_Correo Factura_Numero_CAI MonederoTarj_id " &
+            "Guid SubDoc_Tipo_Consecutivo Factura_Correo Factura_Numero_Acceso Factura_Autorizacion_DTE Identificacion_Correo_CC Actividad_Economica",
             vLlave.Concat({"Tipo_Id", 1, "Bodega_Id", 3, "Cliente_Id", 9L, "Cliente", "Cliente " & pEmp, "Cierre_id", pCierre, "Usuario_Id", 1, "Fecha", vFecha,
             "Resolucion_Fecha", vFecha, "Resolucion_Fec_Vencimiento", vFecha, "Articulos", 2.0, "Gravado", 100.0,
-            "Subtotal", 100.0, "Impuesto", 13.0, "Total", 113.0, "FP_Efectivo", 113.0, "Factura_Origen", "PV", "Estado", "A"}).ToArray()))
+            "Subtotal", 100.0, "Impuesto", 13.0, "Total", 113.0, "Costo", 60.0, "FP_Efectivo", 113.0, "Factura_Origen", "PV", "Estado", "A"}).ToArray()))
         vDatos.Tables.Add(Tabla("Detalle", "Saldo Costo_Unitario Descuento_Monto Descuento_Porc Gasto_Monto Puntaje Regalo Costo_Unitario_Dolar Tipo_Cambio " &
             "Tiene_Serie Peso_Total Costo_Fact Precio_Original Desc_Financiero_Porc Desc_Financiero_Monto PV_Alerta_Id", "Articulo_Nombre Unidad_Simbolo",
             vLlave.Concat({"Articulo_Id", "A-" & pEmp, "Bodega_Id", 3, "Cantidad", 2.0, "Precio_Unitario", 50.0, "Impuesto_Monto", 13.0, "Impuesto_Porc", 13.0,
@@ -92,6 +94,15 @@ Public Class FacturaInsertTests
         Assert.Equal(-2.0, CDbl(Escalar("Select Cola_Cantidad From INV_Cola_Existencias Where Emp_Id = 23500 And Articulo_Id = 'A-23500'")))
     End Sub
 
+    ' Reprint an invoice: a sale of the seeded company 1 (its country format read as a number) is read back.
+    <Fact>
+    Public Sub FacturaReimprimir_LeeLaVentaGuardada()
+        Dim vFactura = CLng(New Random().Next(100000, 999999))
+        Dim vRespuesta = New WCFFacturacion().Factura_Insert(Token(), Venta(1, vFactura, 4))
+        Assert.True(vRespuesta = "", vRespuesta)
+        Assert.Equal(113.0, New WCFFacturacion().Factura_Reimprimir(Token(), 1, 1, 2, vFactura).Total)
+    End Sub
+
     ' Close the till: the till is opened, a sale is made under its closing, the closing (X) totals the
     ' sale and its cash payment, and the daily Z closing sums the closed till.
     <Fact>
@@ -122,6 +133,7 @@ Public Class FacturaInsertTests
         Assert.Equal(100.0, vX.Gravado_TC)
         Assert.Equal(13.0, vX.Impuesto_TC)
         Assert.Equal(1, vX.No_Contados_TC)
+        Assert.Equal(60.0, CDbl(Escalar("Select Cierre_Costo From Caja_Cierre Where Emp_id = 23501 And Cierre_id = 7")))
 
         vRespuesta = vServicio.OperacionCaja_Cerrar_CierreZ(Token(), 23501, 1, 2, 1, New Date(2031, 7, 1, 22, 0, 0))
         Assert.True(vRespuesta = "", vRespuesta)
@@ -129,6 +141,11 @@ Public Class FacturaInsertTests
         Assert.Equal(100.0, CDbl(vZ("Cierre_Gravado")))
         Assert.Equal(13.0, CDbl(vZ("Cierre_Impuesto")))
         Assert.Equal(5, CInt(vZ("Cierre_Tiquete_Inicial")))
+        Assert.Equal(1, CInt(Escalar("Select Cierre_Z_id From Caja_Cierre Where Emp_id = 23501 And Cierre_id = 7")))
+
+        ' Closed again, the closing keeps its Z: the next Z has no sales to take.
+        vServicio.OperacionCaja_Cerrar(Token(), vServicio.OperacionCaja_ListKey(Token(), 23501, 1, 2, 7))
+        Assert.NotEqual("", vServicio.OperacionCaja_Cerrar_CierreZ(Token(), 23501, 1, 2, 1, New Date(2031, 7, 1, 23, 0, 0)))
         Assert.Equal(1, CInt(Escalar("Select Cierre_Z_id From Caja_Cierre Where Emp_id = 23501 And Cierre_id = 7")))
     End Sub
 

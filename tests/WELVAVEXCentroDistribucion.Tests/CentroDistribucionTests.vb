@@ -245,6 +245,8 @@ Public Class DespachoAplicarTests
         Escalar("UPDATE Inv_Despacho_Encabezado SET Desp_Fecha_Prepara = @p1 WHERE Emp_Id = @p0", vEmpresa, Today)
         Escalar("UPDATE Inv_Despacho_Detalle SET Detalle_Cantidad_Auditada = 3, Detalle_Estado = 'AU' WHERE Emp_Id = @p0", vEmpresa)
         Existencias(vEmpresa)
+        ' The 4 ordered, committed at the CEDI when the order was applied (Inv_Pedido_Aplicar).
+        Escalar("UPDATE Articulo_X_Bodega SET AxB_Comprometido = 4 WHERE Emp_Id = @p0", vEmpresa)
 
         Dim vLista = Despacho_Clave(vEmpresa)
         Dim vParam As New ParamFilter()
@@ -259,6 +261,7 @@ Public Class DespachoAplicarTests
         Assert.Equal(3.0, CDbl(Escalar("SELECT Desp_Despachado_Cantidad FROM Inv_Despacho_Encabezado WHERE Emp_Id = @p0", vEmpresa)))
         Assert.Equal(7.0, Existencia_CEDI(vEmpresa))
         Assert.Equal(3.0, Transito(vEmpresa))
+        Assert.Equal(0.0, CDbl(Escalar("SELECT AxB_Comprometido FROM Articulo_X_Bodega WHERE Emp_Id = @p0", vEmpresa)))
 
         Dim vImprimir = Despacho_Clave(vEmpresa)
         Assert.True(vImprimir.Imprimir(), vImprimir.MSG_Error)

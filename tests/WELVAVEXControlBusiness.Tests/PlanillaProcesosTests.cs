@@ -84,7 +84,8 @@ namespace WELVAVEX.ControlBusiness.Tests
 
             List<TRegDetalleSalario> vLineas = new TPlanilla().Consulta_DetalleSalario(Empresa, vEmpleado, vTipo, "7");
             Assert.Equal(new[] { "Salario (15.00) 300000 0", "CCSS 0 31500" }, vLineas.Select(l => l.Nombre + " " + l.Ingreso.ToString("0") + " " + l.Deduccion.ToString("0")));
-            Assert.Equal(300000m, Convert.ToDecimal(Escalar("Select Ingresos From Pl_LibroSalarios Where Empresa = @p0 And Empleado = @p1 And Ano = 2024 And Mes = 3", Empresa, vEmpleado)));
+            TRegLibroSalario vMes = Assert.Single(new TPlanilla().Consulta_LibroSalarios(_Llave, Empresa, vEmpleado));
+            Assert.Equal(300000m, vMes.Ingresos);
             Assert.Equal(new DateTime(2024, 3, 16), new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = Empresa, TipoPlanilla = vTipo }).FechaDesde);
         }
 

@@ -187,8 +187,10 @@ Public Class AnalisisTiemposTests
     Public Sub El_analisis_da_cada_etapa_de_la_orden_con_su_duracion_y_su_retraso()
         Dim vEmpresa = Empresa_Nueva()
         Dim vInicio = New Date(2026, 3, 2, 10, 0, 0)
+        ' The stages not reached hold 1900-01-01, as 019 TExpOrden writes them.
         Escalar("INSERT INTO Exp_Orden_Encabezado_Par (Emp_Id, CC_Id, Orden_Id, Orden_Suc_Factura, Orden_Inicio_Registro, Orden_Fin_Registro, " &
-                "Orden_Fec_Despacho) VALUES (@p0, 1, 8, 2, @p1, @p2, @p3)", vEmpresa, vInicio, vInicio.AddMinutes(5), vInicio.AddMinutes(45))
+                "Orden_Fec_Despacho, Orden_Fec_Factura, Orden_Fec_Ruta, Orden_Fec_Terminada) VALUES (@p0, 1, 8, 2, @p1, @p2, @p3, @p4, @p4, @p4)",
+                vEmpresa, vInicio, vInicio.AddMinutes(5), vInicio.AddMinutes(45), New Date(1900, 1, 1))
         ' Ten minutes to take an order, half an hour to dispatch it.
         Escalar("INSERT INTO Exp_Tiempo (Emp_id, Estatus_Id, Tiempo_Maximo, Tiempo_Cambio) VALUES (@p0, 'O', @p1, @p1)", vEmpresa, New Date(1900, 1, 1, 0, 10, 0))
         Escalar("INSERT INTO Exp_Tiempo (Emp_id, Estatus_Id, Tiempo_Maximo, Tiempo_Cambio) VALUES (@p0, 'D', @p1, @p1)", vEmpresa, New Date(1900, 1, 1, 0, 30, 0))
