@@ -15,6 +15,9 @@ Public MustInherit Class Acceso_Generico
     Protected _ErrorDB As String = ""
     Protected _RowAfected As Integer
     Public MantenerConexionAbierta As Boolean
+    ' Each table a query gives has a name of its own: WCF serializes no unnamed DataTable, and
+    ' callers add several of them to one DataSet.
+    Private Shared _Tablas As Integer
 
     Public Sub New(ByVal pStringDeConexion As String, ByVal pTipoBD As TipoBaseDatos)
         _StringDeConexion = pStringDeConexion
@@ -100,7 +103,7 @@ Public MustInherit Class Acceso_Generico
         Return Llenar(pSql, True)
     End Function
     Private Function Llenar(ByVal pSql As String, ByVal pSoloSchema As Boolean) As DataTable
-        Dim vTabla As New DataTable
+        Dim vTabla As New DataTable("Consulta" & Threading.Interlocked.Increment(_Tablas))
         Iniciar()
         Try
             Using vComando As DbCommand = Comando(pSql)

@@ -159,6 +159,7 @@ Partial Public Class TArticulo
                 .Selected(New TField(TRegArticulo.__ALIAS_TABLA, TRegArticulo.__ArticuloTopVentasMostrar))
                 .Selected(New TField(TRegArticulo.__ALIAS_TABLA, TRegArticulo.__ArticuloFundacion))
                 .Selected(New TField(TRegArticulo.__ALIAS_TABLA, TRegArticulo.__ArticuloMaximoExcesoCEDI))
+                .Selected(New TField(TRegArticulo.__ALIAS_TABLA, "Articulo_Aplica_Regalia"))
                 .From(New TFrom(TRegArticulo.__TABLE, TRegArticulo.__ALIAS_TABLA, True))
                 ' Every row is restricted to the company in _Cols.Emp_Id.
                 .Where(New TField(TRegArticulo.__ALIAS_TABLA, TRegArticulo.__EMPRESA), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))

@@ -773,14 +773,13 @@ Partial Public Class TSeguridad
         Seg_Menu_Opciones_List_ConPermisos_x_Rol = Nothing
         If ValidarConexion(pConexion) Then
             Dim objDatos As New WELVAVEX.Seguridad.TSegMenuOpciones(_Transaccion.Conexion)
-            ' Same country fallback. Here the country is passed to TSegMenuOpciones rather than
-            ' TSegMenu.
+            ' Same country fallback.
             Dim Pais As String = "Costa Rica"
             Dim objParamSeg As New Welvavex.Parametros.TParametrosSeguridad(_Transaccion.Conexion)
             If objParamSeg.ListKey Then
                 Pais = objParamSeg.Col.Pais
             End If
-            If objDatos.List_ConPermisos_x_Rol(pModulo_Id, pRol_Id, Pais) Then
+            If objDatos.List_ConPermisos_x_Rol(pModulo_Id, pRol_Id) Then
                 Seg_Menu_Opciones_List_ConPermisos_x_Rol = objDatos.Data
             Else
                 Seg_Menu_Opciones_List_ConPermisos_x_Rol = GenereDSError(objDatos.MSG_Error)

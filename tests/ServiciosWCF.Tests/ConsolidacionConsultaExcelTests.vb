@@ -73,6 +73,22 @@ Public Class ConsolidacionConsultaExcelTests
         Assert.Equal(75.0, CDbl(Ejecutar("Select Venta_Gravado From DSB_Venta Where Emp_Id = @p0 And Venta_Periodo = '207001'", Emp)))
     End Sub
 
+    ' The branches' goals of a period: the answer serializes as WCF sends it.
+    <Fact>
+    Public Sub CatalogoAux3_SucursalMetaListarXPeriodo()
+        Sucursal()
+        Dim vMeta As New DataTable()
+        For Each vColumna In {"Suc_Id", "Monto", "Merma", "Monto_Ticket_Promedio", "Dias_Habiles"}
+            vMeta.Columns.Add(vColumna, GetType(Double))
+        Next
+        vMeta.Rows.Add(1, 7000, 3, 35, 24)
+        Assert.Equal("", New WCFCatalogoAux3().Sucursal_Meta_Guardar(Token(), Emp, "207002", vMeta))
+
+        Dim vTabla = New WCFCatalogoAux3().Sucursal_Meta_Listar_X_Periodo(Token(), Emp, "207002", 1)
+        Call New Runtime.Serialization.DataContractSerializer(GetType(DataTable)).WriteObject(New MemoryStream, vTabla)
+        Assert.Equal(7000.0, CDbl(Assert.Single(vTabla.Rows.Cast(Of DataRow))("Monto")))
+    End Sub
+
     ' Lists without a session key (companies; branches of a company) and the user's branches.
     <Fact>
     Public Sub ConsultaArticulo_ListasDeEmpresasYSucursales()

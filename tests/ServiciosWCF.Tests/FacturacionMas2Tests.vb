@@ -7,7 +7,7 @@ Imports ServiciosWCF
 ''' them, with a token from the seeded login. Companies 15130-15149 are these tests' own.
 ''' </summary>
 Public Class FacturacionMas2Tests
-    Implements IClassFixture(Of RegistroFacturacion)
+    Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo)
 
     Private Shared Function Token() As String
         Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
@@ -61,5 +61,27 @@ Public Class FacturacionMas2Tests
         Assert.Equal(77L, vNota.Factura_Id)
         Assert.Equal(500.0, vNota.Saldo)
         Assert.Null(vServicio.Devolucion_List_Nota(Token(), 15131, 1, 2, 902))
+    End Sub
+
+    ' Price lookup: an article made through the catalogue, with its branch prices.
+    <Fact>
+    Public Sub ConsultaPrecios_DaLosPreciosDeLaSucursal()
+        Dim vArticulo As New WELVAVEX.AccesoTablas.TRegArticulo
+        vArticulo.Initialize()
+        vArticulo.Emp_Id = 15132
+        vArticulo.Articulo_Id = "P15132-" & New Random().Next(100000, 999999)
+        vArticulo.Nombre = "Te verde"
+        vArticulo.Articulo_Nuevo_Eco_FecInicial = Today
+        vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.Equal("ID:" & vArticulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(Token(), vArticulo))
+        Dim vPrecios As New WELVAVEX.AccesoTablas.TRegArticuloXSucursal
+        vPrecios.Initialize()
+        vPrecios.Emp_Id = 15132 : vPrecios.Suc_Id = 1 : vPrecios.Articulo_Id = vArticulo.Articulo_Id
+        vPrecios.Precio1 = 800 : vPrecios.Precio2 = 750 : vPrecios.Activo_Venta = True
+        Assert.Equal("", New WCFCatalogoAux().AXS_Insert(Token(), vPrecios))
+
+        Dim vLinea = New WCFFacturacion().Consulta_Precios(Token(), 15132, 1, 1, vArticulo.Articulo_Id, 0)
+        Assert.Equal("Te verde", vLinea.Nombre)
+        Assert.Equal({800.0, 750.0}, {CDbl(vLinea.Precio(0)), CDbl(vLinea.Precio(1))})
     End Sub
 End Class

@@ -175,4 +175,27 @@ Public Class SeguridadHerenciaTests
             Call New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub OpcionesConPermisosDelRol_ListaLasDelPadre()
+        Dim llave = Token()
+        Dim padre = NuevoRol(llave, 1, 2)
+        Dim hijo = NuevoRol(llave, padre, 3)
+        Call New WCFSeguridad().Seg_Menu_Opciones_Delete(llave, 1, 5013, 1)
+        Call New WCFSeguridad().Seg_Menu_Delete(llave, 1, 5013)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert(llave, New TRegSegMenu With {.Modulo_Id = 1, .Menu_Id = 5013, .Nombre = "Menu 5013", .Nombre_Corto = "M5013", .Url = "", .Url_Busqueda = "", .Imagen = "", .Url_Detalle = ""}))
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Opciones_Insert(llave, New TRegSegMenuOpciones With {.Modulo_Id = 1, .Menu_Id = 5013, .Opcion_Id = 1, .Nombre = "Opcion 5013", .Url = "", .Imagen = ""}))
+        Dim datos As New DataTable
+        For Each columna In {"Modulo_Id", "Menu_Id", "Opcion_Id", "Rol_Id"}
+            datos.Columns.Add(columna, GetType(Integer))
+        Next
+        datos.Rows.Add(1, 5013, 1, padre)
+        Dim ds As New DataSet
+        ds.Tables.Add(datos)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Opciones_Insert_Permisos_x_Rol(llave, ds))
+
+        ' The child is offered its parent's option, and the grant reached it.
+        Dim opciones = New WCFSeguridad().Seg_Menu_Opciones_List_Con_Permisos_x_Rol(llave, 1, hijo).Tables(0)
+        Assert.Equal(1, CInt(opciones.Select("Opcion_Id = 1 AND Menu_Id = 5013").Single()("TienePermiso")))
+    End Sub
 End Class

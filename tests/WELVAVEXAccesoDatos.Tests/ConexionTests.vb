@@ -69,4 +69,18 @@ Public Class ConexionTests
         Assert.Equal(0, Usuario(t.Conexion, 9201).RowCount)
         t.Conexion.Close()
     End Sub
+
+    ' A query's table has a name (WCF serializes no unnamed DataTable), and several go into one DataSet.
+    <Fact>
+    Public Sub Tablas_de_consultas_se_serializan_y_van_juntas_a_un_DataSet()
+        Dim t As New TTransaction(New Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL))
+        Dim a = Usuario(t.Conexion, 1).Data
+        Dim b = Usuario(t.Conexion, 1).Data
+        t.Conexion.Close()
+        Call New Runtime.Serialization.DataContractSerializer(GetType(DataTable)).WriteObject(New IO.MemoryStream, a)
+        Dim ds As New DataSet
+        ds.Tables.Add(a)
+        ds.Tables.Add(b)
+        Assert.Equal(2, ds.Tables.Count)
+    End Sub
 End Class
