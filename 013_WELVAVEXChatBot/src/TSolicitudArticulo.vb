@@ -630,9 +630,9 @@ Public Class TSolicitudArticulo
                 ' DayOfWeek gives Sunday as 0, so it is mapped to 7. Saturday reads Descuento_Dia6
                 ' and Sunday reads Descuento_Dia7.
                 .Where(New TField("DV", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
-                ' DVAE is left-joined per discount and article. This test on its Emp_Id decides
-                ' whether articles listed in Descuento_Venta_Articulo_Excluido take part.
-                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Ditinto, New TValue("NULL"))
+                ' DVAE is left-joined per discount and article: articles listed in
+                ' Descuento_Venta_Articulo_Excluido take no discount.
+                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
                 ' Each restriction is raw SQL split around the equals operator. It renders as
                 ' "((Descuento_Aplica_Cliente=1 AND VC.Cliente_Id IS NOT NULL) OR
                 ' Descuento_Aplica_Cliente = 0 )". A discount limited to listed clients passes
@@ -713,7 +713,7 @@ Public Class TSolicitudArticulo
                 .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
                 .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
                 .Where(New TField("DV", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
-                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Ditinto, New TValue("NULL"))
+                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
                 .Where(New TField("", "(( Descuento_Aplica_Cliente=1 AND VC.Cliente_Id IS NOT NULL)  OR Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TField("", " 0 )"))
                 .Where(New TField("", "(( Descuento_Aplica_Tipo_Cliente=1 AND TC.Tipo_Cliente_Id IS NOT NULL) OR Descuento_Aplica_Tipo_Cliente"), OperadoresFiltros.Igual, New TField("", " 0 )"))
 
@@ -730,9 +730,9 @@ Public Class TSolicitudArticulo
 
                 .Selected(New TField("DV", "Emp_Id"))
                 .Selected(New TField("T", "Articulo_Id"))
-                .Selected(New TField("DV", "Descuento_Monto"))
                 .Selected(New TField("DV", "Descuento_Precio"))
                 .Selected(New TField("DV", "Descuento_Precio_Default"))
+                .Selected(New TField("DV", "Descuento_Monto"))
 
                 .From(New TFrom("Descuento_Venta", "DV", True))
                 .From(Sub_Join_Descuento_Sucursal)
@@ -788,7 +788,7 @@ Public Class TSolicitudArticulo
                 .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
                 .Where(New TField("DV", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
-                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Ditinto, New TValue("NULL"))
+                .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
 
                 .Where(New TField("", "(( Descuento_Aplica_Cliente=1 AND VC.Cliente_Id IS NOT NULL) OR Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TField("", " 0 )"))
                 .Where(New TField("", "(( Descuento_Aplica_Tipo_Cliente=1 AND TC.Tipo_Cliente_Id IS NOT NULL) OR Descuento_Aplica_Tipo_Cliente"), OperadoresFiltros.Igual, New TField("", " 0 )"))
@@ -799,11 +799,11 @@ Public Class TSolicitudArticulo
 
                 .Selected(New TField("T", "Emp_Id"))
                 .Selected(New TField("T", "Articulo_Id"))
-                .Selected(New TField("C", "Cliente_Descuento", "Descuento_Monto"))
                 ' These zeros keep a client discount from switching the price tier in
                 ' ActualizarPrecio.
                 .Selected(New TField("", 0, "Descuento_Precio"))
                 .Selected(New TField("", 0, "Descuento_Precio_Default"))
+                .Selected(New TField("C", "Cliente_Descuento", "Descuento_Monto"))
 
                 .From(New TFrom(_NombreTablaTemp, "T", True))
 

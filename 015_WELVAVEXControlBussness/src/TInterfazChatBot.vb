@@ -177,7 +177,7 @@ Public Class TInterfazChatBot
                                                     " (Emp_Id SmallInt" &
                                                     ", Suc_Id SmallInt" &
                                                     ", Articulo_Id Varchar(13)" &
-                                                    ", Articulo_Nombre_Ecommerce Varchar(60)" &
+                                                    ", Articulo_Nombre Varchar(60)" &
                                                     ", Articulo_Factor_Unidades SmallInt" &
                                                     ", AxS_Precio1 Decimal(12,6)" &
                                                     ", AxS_Precio2 Decimal(12,6)" &

@@ -256,6 +256,7 @@ static class Translator
         }
         StringAliases(t);
         ForXmlPath(t);
+        UnionNumbers(t);
         // ISNULL('a', 'b'): two literals are of unknown type to PostgreSQL, the first is text as in SQL Server
         for (int i = 0; i < t.Count; i++)
         {
@@ -451,6 +452,23 @@ static class Translator
                 && (t[Prev(t, q)].Is("set") || t[Prev(t, q)].IsSym(",")) && NextTok(t, Next(t, i)).IsSym("="))
                 Remove(t, q, i);
         t[target] = Raw(aliased ? tableName + " AS " + aliasName : tableName);
+    }
+
+    // SELECT ... UNION [ALL] SELECT 0 AS x: a number alone as an item of a later SELECT takes the type of the first
+    // SELECT's item (SQL Server unites a bit column with 0; PostgreSQL no boolean with an integer)
+    static void UnionNumbers(List<Tok> t)
+    {
+        var depths = new Stack<int>();
+        for (int i = 0, depth = 0; i < t.Count; i++)
+        {
+            if (t[i].IsSym("(")) depth++;
+            else if (t[i].IsSym(")")) { depth--; while (depths.Count > 0 && depths.Peek() > depth) depths.Pop(); }
+            else if (t[i].Is("select") && Prev(t, i) is int p && p >= 0 && t[p].IsAny("union", "all")) depths.Push(depth);
+            else if (depths.Count > 0 && depths.Peek() == depth && t[i].IsAny("from", "where", "union", "group", "order", "having")) depths.Pop();
+            else if (depths.Count > 0 && depths.Peek() == depth && t[i].Kind == K.Num && (t[Prev(t, i)].IsSym(",") || t[Prev(t, i)].Is("select"))
+                     && Next(t, i) is int n && n >= 0 && (t[n].IsSym(",") || t[n].Kind == K.Word || t[n].Kind == K.Quoted))
+                t[i] = Raw("'" + t[i].Text + "'");
+        }
     }
 
     // SELECT a 'Name': a string after an item of a select list is its alias, as 'AS Name' is

@@ -89,6 +89,56 @@ Public Class ConsolidacionConsultaExcelTests
         Assert.Equal(7000.0, CDbl(Assert.Single(vTabla.Rows.Cast(Of DataRow))("Monto")))
     End Sub
 
+    ' The ChatBot search (the facade's Consultar_Articulo, which no service serves): the articles of the
+    ' branch whose names are near the searched one, the nearest first, with the client's price and the
+    ' branch's automatic discount, which an article excluded from it does not take.
+    <Fact>
+    Public Sub ChatBot_ConsultarArticulo_ElNombreMasParecidoPrimero()
+        ' Company 13046: the work table holds the company in a SmallInt.
+        Const vEmp As Integer = 13046
+        For Each vTabla In {"Articulo_x_Sucursal", "Articulo", "Parametro", "Parametro_Sucursal", "Cliente", "Descuento_Venta", "Descuento_Venta_Sucursal",
+                            "Descuento_Venta_Articulo", "Descuento_Venta_Articulo_Excluido"}
+            Ejecutar("Delete From " & vTabla & " Where Emp_Id = @p0", vEmp)
+        Next
+        Dim vCodigos As New List(Of String)
+        For Each vNombre In {"Silla rosada", "Silla roja"}
+            Dim vArticulo As New TRegArticulo
+            vArticulo.Initialize()
+            vArticulo.Emp_Id = vEmp
+            vArticulo.Articulo_Id = "CH" & New Random().Next(10000000, 99999999)
+            vArticulo.Nombre = vNombre
+            vArticulo.Codigo_Padre = ""
+            vArticulo.Venta_Bajo_Costo = True
+            vArticulo.Articulo_Nuevo_Eco_FecInicial = Today
+            vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+            Assert.Equal("ID:" & vArticulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(Token(), vArticulo))
+            Dim vPrecios As New TRegArticuloXSucursal
+            vPrecios.Initialize()
+            vPrecios.Emp_Id = vEmp : vPrecios.Suc_Id = 1 : vPrecios.Articulo_Id = vArticulo.Articulo_Id
+            vPrecios.Precio1 = 150 : vPrecios.Costo_Actual = 100 : vPrecios.Activo_Venta = True
+            Assert.Equal("", New WCFCatalogoAux().AXS_Insert(Token(), vPrecios))
+            Ejecutar("Insert Into Descuento_Venta_Articulo (Emp_Id, Descuento_Id, Articulo_Id) Values (@p0, 1, @p1)", vEmp, vArticulo.Articulo_Id)
+            vCodigos.Add(vArticulo.Articulo_Id)
+        Next
+        Ejecutar("Insert Into Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 'Utiliza_Tipo_Precio_Sucursal', 'NO')", vEmp)
+        Ejecutar("Insert Into Parametro_Sucursal (Emp_Id, Suc_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 1, 'Tipo_Precio_Sucursal', '2')", vEmp)
+        Ejecutar("Insert Into Cliente (Emp_Id, Cliente_Id, Cliente_Nombre, Cliente_Precio) Values (@p0, 1, 'Cliente 13046', 1)", vEmp)
+        Ejecutar("Insert Into Descuento_Venta (Emp_Id, Descuento_Id, Descuento_Monto, Descuento_Precio, Descuento_Precio_Default, Descuento_Fecha_Inicio, Descuento_Fecha_Final, " &
+                 "Descuento_Hora_Inicio, Descuento_Hora_Final, Descuento_Dia1, Descuento_Dia2, Descuento_Dia3, Descuento_Dia4, Descuento_Dia5, Descuento_Dia6, Descuento_Dia7, " &
+                 "Descuento_Aplica_Express, Descuento_Aplica_Automatico, Descuento_Aplica_Cliente, Descuento_Aplica_Tipo_Cliente, Descuento_Global) " &
+                 "Values (@p0, 1, 10, 1, 0, @p1, @p2, '19000101 00:00', '19000101 23:59:59', 1, 1, 1, 1, 1, 1, 1, 0, 1, 0, 0, 0)", vEmp, Today.AddDays(-1), Today.AddDays(1))
+        Ejecutar("Insert Into Descuento_Venta_Sucursal (Emp_Id, Descuento_Id, Suc_Id) Values (@p0, 1, 1)", vEmp)
+        Ejecutar("Insert Into Descuento_Venta_Articulo_Excluido (Emp_Id, Descuento_Id, Articulo_Id) Values (@p0, 1, @p1)", vEmp, vCodigos(0))
+
+        Dim vDatos = New WELVAVEX.ControlBussness.TInterfazChatBot().Consultar_Articulo(
+            New ParamFilter With {.Empresa = vEmp, .Sucursal = 1, .Articulo = "", .Nombre = "silla roja", .Cliente = 1}, New TRegCliente With {.Emp_Id = vEmp, .Cliente_Id = 1})
+        Dim vFilas = vDatos.Tables("Articulos").Rows.Cast(Of DataRow).ToArray()
+        Assert.Equal({vCodigos(1), vCodigos(0)}, vFilas.Select(Function(f) CStr(f("Articulo_Id"))).ToArray())
+        Assert.Equal("Silla roja", CStr(vFilas(0)("Articulo_Nombre")))
+        Assert.Equal({150.0, 150.0}, vFilas.Select(Function(f) CDbl(f("AxS_Precio"))).ToArray())
+        Assert.Equal({10.0, 0.0}, vFilas.Select(Function(f) CDbl(f("Desc_Porcentaje"))).ToArray())
+    End Sub
+
     ' Lists without a session key (companies; branches of a company) and the user's branches.
     <Fact>
     Public Sub ConsultaArticulo_ListasDeEmpresasYSucursales()
