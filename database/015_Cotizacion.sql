@@ -13,6 +13,7 @@ CREATE TABLE Exp_Cotizacion_Encabezado (
     Cotizacion_Usuario varchar(100) NULL,
     Cotizacion_Fec_ingreso datetime NULL,
     Cotizacion_Fec_actualizacion datetime NULL,
+    Agencia_Id int NULL,
     PRIMARY KEY (Emp_Id, CC_id, Cotizacion_Id)
 )
 GO

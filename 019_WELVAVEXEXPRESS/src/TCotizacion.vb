@@ -140,6 +140,7 @@ Public Class TCotizacion
             _SQL.Selected(New TField("A", "Cotizacion_Usuario"))
             _SQL.Selected(New TField("A", "Cotizacion_Telefono"))
             _SQL.Selected(New TField("A", "Cotizacion_Fec_ingreso"))
+            _SQL.Selected(New TField("A", "Agencia_Id"))
             _SQL.From(New TFrom("Exp_Cotizacion_Encabezado", "A"))
             _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
             _SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
@@ -313,9 +314,9 @@ Public Class TCotizacion
 
                         Dim EmpresaActual As WELVAVEX.Catalogos.TEmpresa
                         EmpresaActual = New WELVAVEX.Catalogos.TEmpresa(_Transaccion.Conexion)
-                        ' The company, branch and supplier lookups are keyed only by
-                        ' pParam.Empresa. The agency lookup also uses pParam.Agencia, and that
-                        ' agency's Email becomes the recipient.
+                        ' The branch, supplier and agency lookups take pParam.Sucursal,
+                        ' pParam.Proveedor and pParam.Agencia; that agency's Email becomes the
+                        ' recipient.
                         EmpresaActual.col.Emp_Id = pParam.Empresa
                         EmpresaActual.ListKey()
                         _Empresa_Direccion = EmpresaActual.col.Direccion
@@ -325,17 +326,20 @@ Public Class TCotizacion
                         Dim SucursalActual As WELVAVEX.Catalogos.TSucursal
                         SucursalActual = New WELVAVEX.Catalogos.TSucursal(_Transaccion.Conexion)
                         SucursalActual.col.Emp_Id = pParam.Empresa
+                        SucursalActual.col.Suc_Id = pParam.Sucursal
                         SucursalActual.ListKey()
 
                         Dim ProveedorActual As WELVAVEX.Catalogos.TProveedor
                         ProveedorActual = New WELVAVEX.Catalogos.TProveedor(_Transaccion.Conexion)
                         ProveedorActual.col.Emp_Id = pParam.Empresa
+                        ProveedorActual.col.Prov_Id = pParam.Proveedor
                         ProveedorActual.ListKey()
 
 
                         Dim ProveedorAgenciaActual As WELVAVEX.Catalogos.TProveedorAgencia
                         ProveedorAgenciaActual = New WELVAVEX.Catalogos.TProveedorAgencia(_Transaccion.Conexion)
                         ProveedorAgenciaActual.col.Emp_Id = pParam.Empresa
+                        ProveedorAgenciaActual.col.Prov_Id = pParam.Proveedor
                         ProveedorAgenciaActual.col.Agencia_Id = pParam.Agencia
                         ProveedorAgenciaActual.ListKey()
 
@@ -1273,6 +1277,7 @@ Public Class TCotizacion
             _SQL.Into("Cotizacion_Telefono", New TValue(LnEncabezado("Cotizacion_Telefono")))
             _SQL.Into("Cotizacion_Usuario", New TValue(LnEncabezado("Cotizacion_Usuario")))
             _SQL.Into("Cotizacion_Fec_ingreso", New TValue(LnEncabezado("Cotizacion_Fec_ingreso")))
+            _SQL.Into("Agencia_Id", New TValue(LnEncabezado("Agencia_Id")))
             _SQL.Into("Cotizacion_Fec_actualizacion", New TValue(Now))
 
             If _SQL.Execute() Then
@@ -1355,6 +1360,7 @@ Public Class TCotizacion
             _SQL.SetValue("Cotizacion_Cliente", New TValue(LnEncabezado("Cotizacion_Cliente")))
             _SQL.SetValue("Cotizacion_Contacto", New TValue(LnEncabezado("Cotizacion_Contacto")))
             _SQL.SetValue("Cotizacion_Fec_ingreso", New TValue(LnEncabezado("Cotizacion_Fec_ingreso")))
+            _SQL.SetValue("Agencia_Id", New TValue(LnEncabezado("Agencia_Id")))
             _SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
             _SQL.Where(New TField("CC_id"), 0, New TValue(_Cols.CC_Id))
             _SQL.Where(New TField("Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))

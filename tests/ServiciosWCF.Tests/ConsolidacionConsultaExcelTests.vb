@@ -200,10 +200,10 @@ Public Class ConsolidacionConsultaExcelTests
         Dim vDatos As New DataSet
         Dim vEncabezado = vDatos.Tables.Add("Encabezado")
         For Each vColumna In {"Emp_Id", "CC_id", "Suc_Id", "Cotizacion_Precio_total", "Cotizacion_Cliente", "Cotizacion_Contacto",
-                              "Cotizacion_Direccion", "Cotizacion_Email", "Cotizacion_Telefono", "Cotizacion_Usuario", "Cotizacion_Fec_ingreso"}
+                              "Cotizacion_Direccion", "Cotizacion_Email", "Cotizacion_Telefono", "Cotizacion_Usuario", "Cotizacion_Fec_ingreso", "Agencia_Id"}
             vEncabezado.Columns.Add(vColumna, GetType(Object))
         Next
-        vEncabezado.Rows.Add(Emp, 1, 1, 80.0, "Cliente 40700", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today)
+        vEncabezado.Rows.Add(Emp, 1, 1, 80.0, "Cliente 40700", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today, 1)
         Dim vDetalle = vDatos.Tables.Add("Detalle")
         For Each vColumna In {"Articulo_Id", "Cotizacion_cantidad", "Cotizacion_Precio"}
             vDetalle.Columns.Add(vColumna, GetType(Double))

@@ -1,4 +1,6 @@
+Imports System.IO
 Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
 Imports Xunit
 Imports ServiciosWCF
 
@@ -11,14 +13,14 @@ Public Class CotizacionTests
     Private Const Emp As Integer = 19070
 
     ''' <summary>A quotation of company 19070 with two lines (one without quantity), through WCFExpress; its id.</summary>
-    Private Function Insertar(llave As String) As Integer
+    Private Function Insertar(llave As String, Optional empresa As Integer = Emp) As Integer
         Dim datos As New DataSet
         Dim encabezado = datos.Tables.Add("Encabezado")
         For Each columna In {"Emp_Id", "CC_id", "Suc_Id", "Cotizacion_Precio_total", "Cotizacion_Cliente", "Cotizacion_Contacto",
-                             "Cotizacion_Direccion", "Cotizacion_Email", "Cotizacion_Telefono", "Cotizacion_Usuario", "Cotizacion_Fec_ingreso"}
+                             "Cotizacion_Direccion", "Cotizacion_Email", "Cotizacion_Telefono", "Cotizacion_Usuario", "Cotizacion_Fec_ingreso", "Agencia_Id"}
             encabezado.Columns.Add(columna, GetType(Object))
         Next
-        encabezado.Rows.Add(Emp, 1, 1, 300.0, "Cliente 19070", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today)
+        encabezado.Rows.Add(empresa, 1, 1, 300.0, "Cliente 19070", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today, 1)
         Dim detalle = datos.Tables.Add("Detalle")
         For Each columna In {"Articulo_Id", "Cotizacion_cantidad", "Cotizacion_Precio"}
             detalle.Columns.Add(columna, GetType(Double))
@@ -64,5 +66,68 @@ Public Class CotizacionTests
 
         Assert.NotNull(datos)
         Assert.Equal("Cliente 19070", CStr(datos.Tables("Encabezado").Rows(0)("Cotizacion_Cliente")))
+    End Sub
+
+    <Fact>
+    Public Sub Cotizacion_EnviarCotizacion_VaDeLaSucursalALaAgenciaDelProveedor()
+        Dim usuario = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0)
+        Dim llave = usuario.Llave
+        Dim empresa = New WCFCatalogo().Empresa_Insert(llave, New TRegEmpresa With {.Nombre = "Empresa 19070"}, usuario)
+        Assert.StartsWith("ID:", empresa)
+        Dim empId = CInt(empresa.Substring(3))
+        Dim sucursal = New WCFCatalogo().Sucursal_Insert(usuario, New TRegSucursal With {.Emp_Id = empId, .Nombre = "Tienda 19070", .Email = "tienda19070@example.com", .Fec_Apertura = Today})
+        Assert.StartsWith("ID:", sucursal)
+        Dim proveedor = New WCFCatalogo().Proveedor_Insert(llave, New TRegProveedor With {.Emp_Id = empId, .Nombre = "Proveedor 19070"})
+        Assert.StartsWith("ID:", proveedor)
+        Dim agencia As New TRegProveedorAgencia With {.Emp_Id = empId, .Prov_Id = CInt(proveedor.Substring(3)), .Nombre = "Agencia 19070", .Email = "agencia19070@example.com"}
+        Dim agenciaId = New WCFCatalogoAux3().Sucursal_Proveedor_Insert(llave, agencia)
+        Assert.StartsWith("ID:", agenciaId)
+        Dim cotizacionId = Insertar(llave, empId)
+        Dim datos = New WCFExpress().Cotizacion_ListKey(llave, empId, 1, 0, cotizacionId)
+        ' The header's agency filters its lines: the detail is read with it.
+        Assert.NotNull(datos.Tables("Detalle"))
+        ' The caller adds the totals it shows to the header it sends.
+        datos.Tables("Encabezado").Columns.Add("Cotizacion_Impuesto", GetType(Double), "39")
+        datos.Tables("Encabezado").Columns.Add("Cotizacion_Costo_Neto", GetType(Double), "339")
+
+        Dim carpeta = Path.Combine(Path.GetTempPath(), "smtp19070-" & Guid.NewGuid().ToString("N"))
+        Dim servidor As New SmtpStandIn.SmtpReceiver(0, carpeta)
+        servidor.Start()
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim antes As New TQuery(t.Conexion)
+        antes.Selected(New TField("A", "Parametro_Nombre"))
+        antes.Selected(New TField("A", "Parametro_Valor"))
+        antes.From(New TFrom("Parametro_Generales", "A"))
+        Assert.True(antes.Open(), antes.MSG_Error)
+        Dim valores = antes.Data.Rows.Cast(Of DataRow).ToDictionary(Function(r) CStr(r("Parametro_Nombre")), Function(r) r("Parametro_Valor"))
+        Try
+            Correo(t, "127.0.0.1", servidor.Port.ToString)
+            Dim param As New ParamFilter With {.Empresa = empId, .Sucursal = CInt(sucursal.Substring(3)), .Proveedor = CInt(proveedor.Substring(3)),
+                                               .Agencia = CInt(agenciaId.Substring(3)), .Id = cotizacionId}
+            Assert.Equal("", New WCFExpress().Cotizacion_EnviarCotizacion(llave, param, datos))
+            Dim mensaje = File.ReadAllText(Assert.Single(Directory.GetFiles(carpeta, "*.eml")))
+            Assert.Contains("tienda19070@example.com", mensaje)
+            Assert.Contains("agencia19070@example.com", mensaje)
+        Finally
+            servidor.Stop()
+            Correo(t, If(valores.ContainsKey("MailServerAddress"), valores("MailServerAddress"), Nothing), If(valores.ContainsKey("MailPort"), valores("MailPort"), Nothing))
+            t.Conexion.Close()
+        End Try
+    End Sub
+
+    ''' <summary>The shared mail settings of Parametro_Generales (Nothing: none).</summary>
+    Private Shared Sub Correo(t As TTransaction, servidor As Object, puerto As Object)
+        For Each par In {("MailServerAddress", servidor), ("MailPort", puerto)}
+            Dim borrar As New TDelete(t.Conexion)
+            borrar.Table = "Parametro_Generales"
+            borrar.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue(par.Item1))
+            Assert.True(borrar.Execute(), borrar.MSG_Error)
+            If par.Item2 Is Nothing OrElse IsDBNull(par.Item2) Then Continue For
+            Dim poner As New TInsert(t.Conexion)
+            poner.Table = "Parametro_Generales"
+            poner.Into("Parametro_Nombre", New TValue(par.Item1))
+            poner.Into("Parametro_Valor", New TValue(par.Item2))
+            Assert.True(poner.Execute(), poner.MSG_Error)
+        Next
     End Sub
 End Class
