@@ -223,7 +223,7 @@ CREATE TABLE Cliente (
     Cliente_Fax varchar(255) NULL,
     Cliente_Plazo int NULL,
     Cliente_Saldo_Prefactura float NULL,
-    Cliente_Factura_Vencida bit NULL,
+    Cliente_Factura_Vencida bit NOT NULL DEFAULT 0,
     Cliente_Credito_Limite float NULL,
     Cliente_Credito_Saldo float NULL,
     Cliente_Solo_Efectivo int NULL,
@@ -239,13 +239,13 @@ CREATE TABLE Cliente (
     Cliente_Email varchar(255) NULL,
     Cliente_Celular varchar(255) NULL,
     Cliente_Fec_Actualizacion datetime NULL,
-    Cliente_Activo int NULL,
+    Cliente_Activo int NOT NULL DEFAULT 1,
     Cliente_Precio int NULL,
     Cliente_Punto_Gl_Canjeado int NULL,
     Cliente_Punto_Gl_Ganado int NULL,
     Cliente_Plazo_Validez_Cotizacion varchar(255) NULL,
     Cliente_Vendedor_Default int NULL,
-    MonederoTarj_Id varchar(255) NULL,
+    MonederoTarj_Id varchar(255) NOT NULL DEFAULT '',
     Cliente_Apdo varchar(255) NULL,
     Cliente_Custom1 varchar(255) NULL,
     Cliente_Custom2 varchar(255) NULL,
@@ -281,7 +281,7 @@ CREATE TABLE Cliente (
     Nivel1_id int NULL,
     Nivel2_id int NULL,
     Cliente_Dato_Tributario_Vacio int NULL,
-    Cliente_Desc_Financiero float NULL
+    Cliente_Desc_Financiero float NOT NULL DEFAULT 0
 )
 GO
 CREATE TABLE Moneda (

@@ -48,7 +48,7 @@ CREATE TABLE Exp_Cotizacion_Detalle (
     CC_id int NOT NULL,
     Cotizacion_Id int NOT NULL,
     Detalle_Id int NOT NULL,
-    Articulo_Id int NULL,
+    Articulo_Id varchar(50) NULL,
     Cotizacion_cantidad float NULL,
     Cotizacion_Precio float NULL,
     PRIMARY KEY (Emp_Id, CC_id, Cotizacion_Id, Detalle_Id)

@@ -194,9 +194,9 @@ CREATE TABLE Pedido_Encabezado (
     Pedido_Sugerido bit NULL,
     Tipo_PVD int NULL,
     Pedido_Saldo_CEDI bit NULL,
-    Pedido_Estado_Interfaz varchar(10) NULL,
+    Pedido_Estado_Interfaz varchar(10) NOT NULL DEFAULT 'NA',
     Tipo_Articulo_Id int NULL,
-    Pedido_Transporte bit NULL,
+    Pedido_Transporte bit NOT NULL DEFAULT 0,
     Cliente_Id int NULL,
     Prov_Id int NULL,
     Agencia_Id int NULL,
@@ -205,11 +205,11 @@ CREATE TABLE Pedido_Encabezado (
 )
 GO
 -- Stock of an article by branch and warehouse (025 TAXBXS.ListKey) reads these besides the catalog's columns.
-ALTER TABLE Articulo ADD Articulo_Aplica_Lote bit NULL
+ALTER TABLE Articulo ADD Articulo_Aplica_Lote bit NOT NULL DEFAULT 0
 GO
-ALTER TABLE Articulo ADD Articulo_Vence bit NULL
+ALTER TABLE Articulo ADD Articulo_Vence bit NOT NULL DEFAULT 0
 GO
-ALTER TABLE Articulo ADD Articulo_Dias_Vence int NULL
+ALTER TABLE Articulo ADD Articulo_Dias_Vence int NOT NULL DEFAULT 0
 GO
 ALTER TABLE Articulo_x_Sucursal ADD AxS_Activo bit NULL
 GO
@@ -363,7 +363,7 @@ CREATE TABLE Orden_Local_Encabezado (
     Orden_Observacion varchar(500) NULL,
     Orden_Costo_Bruto float NULL,
     Orden_Descuento float NULL,
-    Orden_ProntoPago float NULL,
+    Orden_ProntoPago float NOT NULL DEFAULT 0,
     Orden_Impuesto float NULL,
     Orden_Gasto float NULL,
     Orden_Bonificacion_Monto float NULL,
@@ -381,10 +381,10 @@ CREATE TABLE Orden_Local_Encabezado (
     Orden_Fecha_Entrada_Estimada datetime NULL,
     Orden_Descuento_Financiero float NULL,
     Orden_Dias_Descuento_Financiero int NULL,
-    Orden_Contador int NULL,
+    Orden_Contador int NOT NULL DEFAULT 0,
     Orden_Costo_Neto_Dolar float NULL,
     Orden_Compra_Dirigida_Id int NULL,
-    Pedido_Id int NULL,
+    Pedido_Id int NOT NULL DEFAULT 0,
     PRIMARY KEY (Emp_Id, Suc_Id, Orden_Id)
 )
 GO

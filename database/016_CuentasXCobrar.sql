@@ -137,7 +137,7 @@ CREATE TABLE Ticket_Cola_Acumulados (
     Emp_Id bigint NULL,
     Suc_Id bigint NULL,
     Caja_Id int NULL,
-    Factura_Id varchar(255) NULL,
+    Factura_Id bigint NULL,
     Factura_Tipo int NULL,
     Cierre_Id bigint NULL,
     Factura_Aplicada bit NULL,

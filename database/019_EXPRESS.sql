@@ -107,10 +107,10 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
     Orden_Fec_Terminada datetime NULL,
     Orden_Usuario_Terminada varchar(255) NULL,
     Orden_Liquidada int NULL,
-    Orden_Usuario_Liquida varchar(255) NULL,
+    Orden_Usuario_Liquida int NULL,
     Orden_Fec_Liquidada datetime NULL,
     Orden_Total float NULL,
-    Ubicacion_Id int NULL,
+    Ubicacion_Id varchar(50) NULL,
     Orden_Fec_Ruta_Prom datetime NULL,
     Orden_Ubicacion_Lado varchar(255) NULL,
     Orden_Observaciones varchar(255) NULL,
@@ -176,7 +176,7 @@ CREATE TABLE Exp_Orden_Encabezado_Par (
 )
 GO
 CREATE TABLE Exp_Orden_Encabezado (
-    Ubicacion_Id int NULL,
+    Ubicacion_Id varchar(50) NULL,
     Cliente_Id int NULL,
     Zona_Id bigint NULL,
     Orden_Inicio_Registro datetime NULL,
@@ -400,7 +400,7 @@ CREATE TABLE Exp_Orden_Historico (
     Emp_Id int NULL,
     CC_Id int NULL,
     Orden_Id int NULL,
-    Ubicacion_Id int NULL,
+    Ubicacion_Id varchar(50) NULL,
     Cliente_Id int NULL,
     Fecha_Ingreso datetime NULL
 )
@@ -431,7 +431,7 @@ CREATE TABLE Exp_Ubicacion_Detalle (
     Latitud float NULL,
     Longitud float NULL,
     Emp_Id int NULL,
-    Ubicacion_Id int NULL,
+    Ubicacion_Id varchar(50) NULL,
     Detalle_Id int NULL,
     Ubicacion_Nombre varchar(255) NULL,
     Ubicacion_Localidad varchar(255) NULL,
@@ -461,7 +461,7 @@ CREATE TABLE Exp_Ubicacion_Util (
     Loc_Solicitud_Id varchar(255) NULL,
     Emp_Id int NULL,
     CC_Id int NULL,
-    Ubicacion_Id int NULL,
+    Ubicacion_Id varchar(50) NULL,
     Detalle_Id bigint NULL,
     Usuario_Id_Solicita int NULL,
     Loc_Fecha_Solicitud datetime NULL,

@@ -355,7 +355,7 @@ GO
 -- TDespacho.Insertar_Cola_FE), so the key is generated; TFacturaElectronica.Procesa_Cola_Contingencia
 -- works it oldest first and moves each sent row to the history.
 CREATE TABLE FE_Cola_Contingencia (
-    Factura_Numero_Acceso int NULL,
+    Factura_Numero_Acceso varchar(100) NULL,
     Factura_Identificador_FE varchar(255) NULL,
     Cola_Id bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Emp_Id int NOT NULL,

@@ -240,7 +240,7 @@ CREATE TABLE Pl_RangosRenta (
     Usuario_Modifica varchar(200) NULL,
     Usuario_Fecha_Actualiza datetime NULL,
     Desde money NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- PL_SalarioActual (TDetalleSalario.cs:151).
@@ -291,7 +291,7 @@ CREATE TABLE PL_TablaLiquidacion (
     BasePromedioDias money NULL,
     Usuario_Modifica varchar(200) NULL,
     Usuario_Fecha_Actualiza datetime NULL,
-    id int NULL,
+    id int IDENTITY(1,1) NOT NULL,
     Tipo int NULL
 )
 GO

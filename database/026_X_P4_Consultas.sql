@@ -94,7 +94,7 @@ CREATE TABLE PL_Empleados_Salud_Datos_Clinicos (
 )
 GO
 CREATE TABLE PL_ParametrosGenerales (
-    ID int NOT NULL PRIMARY KEY,
+    ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Muestra_DiasVacaciones bit NULL,
     Tipo_Cambio decimal(18,4) NULL,
     Usuario_Modifica varchar(50) NULL,
