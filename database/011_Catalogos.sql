@@ -1502,7 +1502,7 @@ GO
 CREATE TABLE Exp_Control_Monitoreo (
     Emp_Id int NULL,
     Suc_Id int NULL,
-    Monitoreo varchar(255) NULL
+    Monitoreo int NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TFacturaObservacionArchivo.vb:45

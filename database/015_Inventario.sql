@@ -195,7 +195,7 @@ CREATE TABLE Pedido_Encabezado (
     Tipo_PVD int NULL,
     Pedido_Saldo_CEDI bit NULL,
     Pedido_Estado_Interfaz varchar(10) NOT NULL DEFAULT 'NA',
-    Tipo_Articulo_Id int NULL,
+    Tipo_Articulo_Id int NOT NULL DEFAULT 0,
     Pedido_Transporte bit NOT NULL DEFAULT 0,
     Cliente_Id int NULL,
     Prov_Id int NULL,
@@ -352,7 +352,7 @@ CREATE TABLE Proveedor (
 GO
 -- Orden_Local_Encabezado: local purchase orders (025 TOrdenLocal).
 CREATE TABLE Orden_Local_Encabezado (
-    Orden_Estado_Interfaz varchar(255) NULL,
+    Orden_Estado_Interfaz varchar(255) NOT NULL DEFAULT 'NA',
     Emp_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Orden_Id bigint NOT NULL,

@@ -125,6 +125,7 @@ Partial Public Class TExpOrden
         _Pago = New DataTable()
         _Servicio = New DataTable()
         _ExpUbicacion = New DataTable()
+        _Servicio_Impuesto = New DataTable()
 
 
         _Encabezado.TableName = "Encabezado"
@@ -133,6 +134,7 @@ Partial Public Class TExpOrden
         _Pago.TableName = "Pago"
         _Servicio.TableName = "Servicio"
         _ExpUbicacion.TableName = "Ubicacion"
+        _Servicio_Impuesto.TableName = "Servicio_Impuesto"
 
         _Encabezado.Columns.Add(New DataColumn("Emp_Id", Type.GetType("System.Int32")))
         _Encabezado.Columns.Add(New DataColumn("CC_Id", Type.GetType("System.Int32")))
@@ -213,6 +215,14 @@ Partial Public Class TExpOrden
         _Servicio.Columns.Add(New DataColumn("Monto", Type.GetType("System.Double")))
         _Servicio.Columns.Add(New DataColumn("Impuesto", Type.GetType("System.Double")))
         _Servicio.Columns.Add(New DataColumn("Total", Type.GetType("System.Double")))
+
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Emp_Id", Type.GetType("System.Int32")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("CC_Id", Type.GetType("System.Int32")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Orden_Id", Type.GetType("System.Int64")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Servicio_Id", Type.GetType("System.Int32")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Impuesto_Id", Type.GetType("System.Int32")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Porc", Type.GetType("System.Double")))
+        _Servicio_Impuesto.Columns.Add(New DataColumn("Monto", Type.GetType("System.Double")))
 
         _ExpUbicacion.Columns.Add(New DataColumn("Emp_Id", Type.GetType("System.Int32")))
         _ExpUbicacion.Columns.Add(New DataColumn("Ubicacion_Id", Type.GetType("System.String")))

@@ -45,7 +45,7 @@ Public Class ComprasLocalesTests
         Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Costo_Actual, AxS_Precio1, AxS_Activo, AxS_Activo_Venta) Values (@p0, 1, @p1, 4, 9, 1, 1)", Emp, vArticulo)
         Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 5, 0)", Emp, vArticulo)
         If CInt(Escalar("Select Count(*) From Proveedor Where Emp_Id = @p0 And Prov_Id = 3", Emp)) = 0 Then
-            Escalar("Insert Into Proveedor (Emp_Id, Prov_Id, Prov_Nombre) Values (@p0, 3, 'Ferreteria')", Emp)
+            Escalar("Insert Into Proveedor (Emp_Id, Prov_Id, Prov_Nombre, Proveedor_Activo) Values (@p0, 3, 'Ferreteria', 1)", Emp)
         End If
         Return vArticulo
     End Function
@@ -84,6 +84,15 @@ Public Class ComprasLocalesTests
     Private Shared Function Estado(pOrden As Long) As String
         Return CStr(Escalar("Select Orden_Estado From Orden_Local_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1", Emp, pOrden))
     End Function
+
+    ' A local order made by the site is read back by its key (Orden_Local_ListKey).
+    <Fact>
+    Public Sub OrdenLocal_ListKey_LeeLaOrdenCreada()
+        Dim vLlave = Token()
+        Dim vOrden = Orden_Aplicada(vLlave, Articulo())
+        Dim vDatos = New WCFInventario().Orden_Local_ListKey(vLlave, Emp, 1, 2, CInt(vOrden.Tables("Encabezado").Rows(0)("Orden_Id")), 0)
+        Assert.Equal(60.0, CDbl(vDatos.Tables(0).Rows(0)("Orden_Costo_Neto")))
+    End Sub
 
     ' Applying an order puts its goods in transit; applying its receipt adds them to the stock, averages
     ' the cost, takes them out of transit and leaves the order received.

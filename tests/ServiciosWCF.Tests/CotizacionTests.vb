@@ -21,10 +21,10 @@ Public Class CotizacionTests
         encabezado.Rows.Add(Emp, 1, 1, 300.0, "Cliente 19070", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today)
         Dim detalle = datos.Tables.Add("Detalle")
         For Each columna In {"Articulo_Id", "Cotizacion_cantidad", "Cotizacion_Precio"}
-            detalle.Columns.Add(columna, GetType(Double))
+            detalle.Columns.Add(columna, GetType(Object))
         Next
-        detalle.Rows.Add(1, 3, 100)
-        detalle.Rows.Add(2, 0, 50)
+        detalle.Rows.Add("CAFE-19070", 3.0, 100.0)
+        detalle.Rows.Add("TE-19070", 0.0, 50.0)
 
         Dim respuesta = New WCFExpress().Cotizacion_Insert(llave, datos)
         Assert.StartsWith("ID:", respuesta)
@@ -52,7 +52,7 @@ Public Class CotizacionTests
         lineas.Where(New TField("A", "Cotizacion_Id"), 0, New TValue(cotizacionId))
         Assert.True(lineas.Open(), lineas.MSG_Error)
         t.Conexion.Close()
-        Assert.Equal({1}, lineas.Data.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Articulo_Id"))).ToArray())
+        Assert.Equal({"CAFE-19070"}, lineas.Data.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Articulo_Id"))).ToArray())
     End Sub
 
     <Fact>
