@@ -113,6 +113,21 @@ Public Class CatalogoTests
         Assert.Equal(3500.0, New WCFCatalogoAux().Camion_ListKey(llave, Emp, camionId).Peso_Maximo)
     End Sub
 
+    ' Customers: a customer made by the site is read back by its key.
+    <Fact>
+    Public Sub Clientes_IdaYVuelta()
+        Dim llave = Token()
+        Dim cliente As New TRegCliente
+        cliente.Initialize()
+        cliente.Emp_Id = 1
+        cliente.Cadena_Id = 1
+        cliente.Nombre = "Cliente 15"
+        Dim clienteId = Id(New WCFCatalogoAux().Cliente_Insert(llave, cliente))
+        Dim leido = New WCFCatalogoAux().Cliente_ListKey(llave, 1, 1, clienteId)
+        Assert.Equal("Cliente 15", leido.Nombre)
+        Assert.True(leido.Activo)
+    End Sub
+
     ' Customers: a customer type.
     <Fact>
     Public Sub TiposCliente_IdaYVuelta()

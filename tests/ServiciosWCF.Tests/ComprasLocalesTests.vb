@@ -94,6 +94,33 @@ Public Class ComprasLocalesTests
         Assert.Equal(60.0, CDbl(vDatos.Tables(0).Rows(0)("Orden_Costo_Neto")))
     End Sub
 
+    ' An applied CEDI order made by the site is turned into a dispatch by its picking list.
+    <Fact>
+    Public Sub Pedido_Aplicado_PickingListHaceElDespacho()
+        Dim vLlave = Token()
+        Dim vFecha As New Date(2031, 3, 1)
+        Dim vPedido As New DataSet
+        vPedido.Tables.Add(Tabla("Encabezado", New Dictionary(Of String, Object) From {
+            {"Emp_Id", Emp}, {"Suc_Id", 1}, {"CEDI_Id", 1}, {"Cliente_Id", 0}, {"Bodega_Cedi", 2}, {"Pedido_Tipo", 1}, {"Pedido_PreFactura", 0},
+            {"Pedido_Costo_Bruto", 12.0}, {"Pedido_Descuento", 0.0}, {"Pedido_Impuesto", 0.0}, {"Pedido_Costo_Neto", 12.0}, {"Pedido_Estado", "AP"},
+            {"Pedido_Usuario_Crea", 1}, {"Pedido_Fecha_Aplica", vFecha}, {"Pedido_Usuario_Aplica", 1}, {"Pedido_Fecha_Anula", vFecha}, {"Pedido_Usuario_Anula", 0},
+            {"Pedido_Fecha_Prepara", vFecha}, {"Pedido_Usuario_Prepara", 0}, {"Pedido_Lineas", 1}, {"Pedido_Cantidad", 3}, {"Pedido_Tipo_Transito", "N"},
+            {"Pedido_Observacion", ""}, {"Pedido_Sugerido", False}, {"Tipo_PVD", 0}, {"Pedido_Saldo_CEDI", False}, {"Prov_Id", 3}, {"Agencia_Id", 1}}))
+        vPedido.Tables.Add(Tabla("Detalle", New Dictionary(Of String, Object) From {
+            {"Articulo_Id", Articulo()}, {"SubPedido_Id", 0}, {"Detalle_Transito", False}, {"Detalle_Estado", "AP"}, {"Detalle_Fecha", vFecha},
+            {"Sugerido_Original", 0.0}, {"Detalle_Cantidad", 3.0}, {"Detalle_Despachado", 0.0}, {"Detalle_Despachado_Consig", 0.0}, {"Detalle_Despachado_Firme", 0.0},
+            {"Detalle_Precio_Unitario", 4.0}, {"Detalle_Costo_Bruto", 12.0}, {"Detalle_Descuento", 0.0}, {"Detalle_Impuesto", 0.0}, {"Detalle_Costo_Neto", 12.0},
+            {"Sugerido_Diferencia", 0.0}, {"Detalle_Existencia", 0.0}, {"Detalle_Existencia_Cedi", 5.0}, {"Detalle_PromedioVentaDiaria", 0.0},
+            {"Detalle_Cant_Transito", 0.0}, {"Detalle_Cantidad_Minima", 0.0}, {"Detalle_Comprometido", 0.0}, {"Detalle_Factor_Unitario", 1},
+            {"Detalle_Maximo_Existencia", 0.0}, {"Detalle_Minimo_Existencia", 0.0}, {"Detalle_Rotacion_EnDias", 0.0}}))
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Pedido_Insert(vLlave, vPedido)
+        Assert.StartsWith("ID:", vRespuesta)
+        Dim vPedidoId = CInt(vRespuesta.Substring(3))
+        Assert.Equal(1, vServicio.Pedido_Despacho_PickingList(vLlave, Emp, 1, vPedidoId, False, 1).Tables("Picking").Rows.Count)
+        Assert.Equal("PR", CStr(Escalar("Select Pedido_Estado From Pedido_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Pedido_Id = @p1", Emp, vPedidoId)))
+    End Sub
+
     ' Applying an order puts its goods in transit; applying its receipt adds them to the stock, averages
     ' the cost, takes them out of transit and leaves the order received.
     <Fact>

@@ -92,6 +92,27 @@ Public Class FacturaInsertTests
         Assert.Equal(-2.0, CDbl(Escalar("Select Cola_Cantidad From INV_Cola_Existencias Where Emp_Id = 23500 And Articulo_Id = 'A-23500'")))
     End Sub
 
+    ' A sale made in contingency is saved and queued for e-invoicing; it is listed among its till closing's
+    ' documents, and the return check of the sale answers (no return).
+    <Fact>
+    Public Sub FacturaInsert_ContingenciaEnColaYEnLosDocumentosDelCierre()
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias", "FE_Cola_Contingencia"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = 23503")
+        Next
+        Dim vDatos = Venta(23503, 78L, 4)
+        vDatos.Tables("Encabezado").Rows(0)("Factura_Num_Contingencia") = 5
+        vDatos.Tables("Encabezado").Columns.Add("Factura_Numero_Acceso")
+        vDatos.Tables("Encabezado").Rows(0)("Factura_Numero_Acceso") = ""
+        Dim vServicio As New WCFFacturacion()
+        Dim vRespuesta = vServicio.Factura_Insert(Token(), vDatos)
+        Assert.True(vRespuesta = "", vRespuesta)
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From FE_Cola_Contingencia Where Emp_Id = 23503 And Factura_Id = 78")))
+
+        Dim vDocumentos = vServicio.obtenerDocumentosDeCierre(Token(), 23503, 1, 1, 2, 4).Tables(0)
+        Assert.Equal({78L}, vDocumentos.Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToArray())
+        Assert.Equal(0, vServicio.Verificar_FacturaTieneDevolucion(Token(), 23503, 1, 1, 2, 78L).Rows.Count)
+    End Sub
+
     ' Close the till: the till is opened, a sale is made under its closing, the closing (X) totals the
     ' sale and its cash payment, and the daily Z closing sums the closed till.
     <Fact>

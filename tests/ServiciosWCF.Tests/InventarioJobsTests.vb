@@ -142,4 +142,30 @@ Public Class InventarioJobsTests
         Escalar("Insert Into Orden_Exterior_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Orden_Estado) Values (2217, 1, 5, 2, 3, 'AN')")
         Assert.Equal("La Orden de Compra Exterior 5 fue anulada por otro usuario.", New WCFInventario().Orden_Exterior_Anular(Token(), 2217, 1, 2, 5, 1))
     End Sub
+
+    ' Warehouses: one made by the site gets its unplaced X, Y and Z positions.
+    <Fact>
+    Public Sub Bodega_NuevaConSusTresPosiciones()
+        Dim vBodega = CInt(New WCFCatalogo().Bodega_Insert(Token(), New TRegBodega With {.Emp_Id = 2218, .Suc_Id = 1, .Nombre = "Bodega 2218"}).Substring(3))
+        Assert.Equal("(No Ubicado)|(No Ubicado)|(No Ubicado)", CStr(Escalar("Select X.Posicion_X_Nombre + '|' + Y.Posicion_Y_Nombre + '|' + Z.Posicion_Z_Nombre " &
+            "From Inv_Posicion_X X, Inv_Posicion_Y Y, Inv_Posicion_Z Z Where X.Emp_Id = 2218 And X.Bodega_Id = @p0 And Y.Emp_Id = 2218 And Y.Bodega_Id = @p0 " &
+            "And Z.Emp_Id = 2218 And Z.Bodega_Id = @p0", vBodega)))
+    End Sub
+
+    ' Stock queries: an article the site made in the catalogue, the branch and a warehouse is read back.
+    <Fact>
+    Public Sub Existencia_DeUnArticuloCreadoPorElSitio()
+        Dim vLlave = Token()
+        Dim vArticulo As New TRegArticulo
+        vArticulo.Initialize()
+        vArticulo.Emp_Id = 1
+        vArticulo.Articulo_Id = "A2218-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        vArticulo.Nombre = "Arandela"
+        vArticulo.Articulo_Nuevo_Eco_FecInicial = Today
+        vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.Equal("ID:" & vArticulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(vLlave, vArticulo))
+        Assert.Equal("", New WCFCatalogoAux().AXS_Insert(vLlave, New TRegArticuloXSucursal With {.Emp_Id = 1, .Suc_Id = 1, .Articulo_Id = vArticulo.Articulo_Id, .Activo = True}))
+        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(vLlave, New TRegArticuloXBodega With {.Emp_Id = 1, .Suc_Id = 1, .Bodega_Id = 1, .Articulo_Id = vArticulo.Articulo_Id, .Activo = True, .Existencia = 4}))
+        Assert.Equal(4.0, New WCFInventario().Articulo_ListKey(vLlave, 1, 1, 1, vArticulo.Articulo_Id).Existencia)
+    End Sub
 End Class

@@ -131,6 +131,33 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void ParametrosGenerales_GuardarNumeraLaFilaQueSeLista()
+        {
+            string vMarca = "pg" + Guid.NewGuid().ToString("N").Substring(0, 10);
+            Assert.Equal("0", new TPlanilla().ParametrosGenerales_Guardar(_Llave, new TRegParametrosGenerales { UbicacionFotos = vMarca, Usuario_Modifica = "test" }));
+            TRegParametrosGenerales vGuardado = new TPlanilla().ParametrosGenerales_Listar(_Llave, new ParamFilter()).Single(p => p.UbicacionFotos == vMarca);
+            Assert.True(vGuardado.ID > 0);
+            Assert.Equal("", new TPlanilla().ParametrosGenerales_Eliminar(_Llave, vGuardado.ID));
+        }
+
+        [Fact]
+        public void RangosRentaYTablaLiquidacion_LoGuardadoSeListaYSeElimina()
+        {
+            decimal vDesde = 16150001m;
+            Ejecutar("Delete From Pl_RangosRenta Where Desde = @p0", vDesde);
+            new TPlanilla().RangosRenta_Guardar(_Llave, new TRegRangosRenta { Desde = vDesde, Hasta = vDesde + 1000, Porcentaje = 10, Base = 0, Exceso = vDesde, Usuario_Modifica = "test" });
+            Assert.Contains(new TPlanilla().RangosRenta_Listar(_Llave, new ParamFilter()), r => r.Desde == vDesde && r.Consecutivo > 0);
+            Assert.Equal("", new TPlanilla().RangosRenta_Eliminar(_Llave, vDesde));
+            Assert.DoesNotContain(new TPlanilla().RangosRenta_Listar(_Llave, new ParamFilter()), r => r.Desde == vDesde);
+
+            Ejecutar("Delete From PL_TablaLiquidacion Where Tipo = 16151");
+            new TPlanilla().TablaLiquidacion_Guardar(_Llave, new TRegTablaLiquidacion { Tipo = 16151, Desde = 0, Hasta = 365, Valor = 20, BasePromedioDias = 6, Usuario_Modifica = "test" });
+            TRegTablaLiquidacion vRango = new TPlanilla().TablaLiquidacion_Listar(_Llave, new ParamFilter { TipoDoc = 16151 }).Single();
+            Assert.Equal("", new TPlanilla().TablaLiquidacion_Eliminar(_Llave, vRango.id));
+            Assert.DoesNotContain(new TPlanilla().TablaLiquidacion_Listar(_Llave, new ParamFilter { TipoDoc = 16151 }), r => r.Tipo == 16151);
+        }
+
+        [Fact]
         public void EmpleadoImagen_GuardarYConsultarLaImagenDelEmpleado()
         {
             Ejecutar("Delete From PL_Empleado_Imagen Where Empresa = @p0", Empresa + 7);

@@ -59,25 +59,25 @@ Public Class ReciboTests
         vPagos.Rows.Add(1, "", "Efectivo", "", 1, 0, "", 0, 50, 50, 1, 0, 0, 0, 0, False, 9)
         vPagos.Rows.Add(2, "4111", "Tarjeta", "A1", 1, 0, "", 3, 30, 30, 1, 0, 0, 0, 4, False, 9)
         Dim vRecibo As New TCXCRecibo(Transaccion().Conexion)
-        vRecibo.Col = Recibo("R16-1")
+        vRecibo.Col = Recibo("1601")
         vRecibo.Col.Pago = New DataSet()
         vRecibo.Col.Pago.Tables.Add(vPagos)
         Assert.True(vRecibo.Aplicar_LDCOM(), vRecibo.MSG_Error)
 
-        Assert.Equal("AP", CStr(Ejecutar("Select Recibo_Estado From CXC_Recibo Where Emp_Id = 16000 And Recibo_Id = 'R16-1'")))
-        Assert.Equal("1,2", CStr(Ejecutar("Select Cast(Min(Pago_Id) As varchar(5)) + ',' + Cast(Max(Pago_Id) As varchar(5)) From CXC_Recibo_Pago Where Emp_Id = 16000 And Recibo_Id = 'R16-1'")))
-        Assert.Equal("6|9|0", CStr(Ejecutar("Select Cast(Factura_Tipo As varchar(5)) + '|' + Cast(Cierre_Id As varchar(5)) + '|' + Cast(Cast(Factura_Aplicada As int) As varchar(1)) From Ticket_Cola_Acumulados Where Emp_Id = 16000 And Factura_Id = 'R16-1'")))
+        Assert.Equal("AP", CStr(Ejecutar("Select Recibo_Estado From CXC_Recibo Where Emp_Id = 16000 And Recibo_Id = '1601'")))
+        Assert.Equal("1,2", CStr(Ejecutar("Select Cast(Min(Pago_Id) As varchar(5)) + ',' + Cast(Max(Pago_Id) As varchar(5)) From CXC_Recibo_Pago Where Emp_Id = 16000 And Recibo_Id = '1601'")))
+        Assert.Equal("6|9|0", CStr(Ejecutar("Select Cast(Factura_Tipo As varchar(5)) + '|' + Cast(Cierre_Id As varchar(5)) + '|' + Cast(Cast(Factura_Aplicada As int) As varchar(1)) From Ticket_Cola_Acumulados Where Emp_Id = 16000 And Factura_Id = 1601")))
 
         ' A payment line without Tipo_Id fails after the header is written: the whole receipt is rolled back.
         vPagos.Rows(1)("Tipo_Id") = DBNull.Value
         vRecibo = New TCXCRecibo(Transaccion().Conexion)
-        vRecibo.Col = Recibo("R16-2")
+        vRecibo.Col = Recibo("1602")
         vRecibo.Col.Pago = New DataSet()
         vRecibo.Col.Pago.Tables.Add(vPagos.Copy())
         Assert.False(vRecibo.Aplicar_LDCOM())
         Assert.NotEqual("", vRecibo.MSG_Error)
-        Assert.Equal(0, CInt(Ejecutar("Select Count(*) From CXC_Recibo Where Emp_Id = 16000 And Recibo_Id = 'R16-2'")))
-        Assert.Equal(0, CInt(Ejecutar("Select Count(*) From CXC_Recibo_Pago Where Emp_Id = 16000 And Recibo_Id = 'R16-2'")))
+        Assert.Equal(0, CInt(Ejecutar("Select Count(*) From CXC_Recibo Where Emp_Id = 16000 And Recibo_Id = '1602'")))
+        Assert.Equal(0, CInt(Ejecutar("Select Count(*) From CXC_Recibo_Pago Where Emp_Id = 16000 And Recibo_Id = '1602'")))
     End Sub
 
     Private Shared Function Nota(pNumero As String, pCuenta As String) As TCXCNotas
