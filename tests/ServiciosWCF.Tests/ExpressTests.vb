@@ -80,53 +80,65 @@ Public Class ExpressTests
         sucursal.Emp_Id = EmpOrden
         sucursal.Nombre = "Sucursal 19025"
         Dim sucursalId = Id(New WCFCatalogo().Sucursal_Insert(usuario, sucursal))
-        Dim bodegaId = Id(New WCFCatalogo().Bodega_Insert(usuario.Llave, New TRegBodega With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Nombre = "Bodega 19025"}))
-        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
-        Dim ins As New TInsert(t.Conexion)
-        ins.Table = "Parametro_Sucursal"
-        ins.Into("Emp_Id", New TValue(EmpOrden))
-        ins.Into("Suc_Id", New TValue(sucursalId))
-        ins.Into("Parametro_Nombre", New TValue("Bodega_Facturacion"))
-        ins.Into("Parametro_Valor", New TValue(CStr(bodegaId)))
-        Assert.True(ins.Execute(), ins.MSG_Error)
-        Dim articulo As New TRegArticulo
-        articulo.Initialize()
-        articulo.Emp_Id = EmpOrden
-        articulo.Articulo_Id = "E19025-" & sucursalId
-        articulo.Nombre = "Pizza"
-        articulo.Articulo_Nuevo_Eco_FecInicial = Today
-        articulo.Articulo_Nuevo_Eco_FecFinal = Today
-        Assert.Equal("ID:" & articulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(usuario.Llave, articulo))
-        Assert.Equal("", New WCFCatalogoAux().AXS_Insert(usuario.Llave, New TRegArticuloXSucursal With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Articulo_Id = articulo.Articulo_Id, .Activo = True}))
-        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(usuario.Llave, New TRegArticuloXBodega With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Bodega_Id = bodegaId, .Articulo_Id = articulo.Articulo_Id, .Activo = True, .Existencia = 5}))
-        Dim ccId = Id(New WCFExpress().CallCenter_Insert(usuario.Llave, New TRegCallCenter With {.Emp_id = EmpOrden, .Nombre = "Call Center pedidos 19025", .Cadena_id = 1}))
+        ' The branch leaves the seeded user's branches at the end (other tests read them).
+        Try
+            Dim bodegaId = Id(New WCFCatalogo().Bodega_Insert(usuario.Llave, New TRegBodega With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Nombre = "Bodega 19025"}))
+            Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+            Dim ins As New TInsert(t.Conexion)
+            ins.Table = "Parametro_Sucursal"
+            ins.Into("Emp_Id", New TValue(EmpOrden))
+            ins.Into("Suc_Id", New TValue(sucursalId))
+            ins.Into("Parametro_Nombre", New TValue("Bodega_Facturacion"))
+            ins.Into("Parametro_Valor", New TValue(CStr(bodegaId)))
+            Assert.True(ins.Execute(), ins.MSG_Error)
+            Dim articulo As New TRegArticulo
+            articulo.Initialize()
+            articulo.Emp_Id = EmpOrden
+            articulo.Articulo_Id = "E19025-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            articulo.Nombre = "Pizza"
+            articulo.Articulo_Nuevo_Eco_FecInicial = Today
+            articulo.Articulo_Nuevo_Eco_FecFinal = Today
+            Assert.Equal("ID:" & articulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(usuario.Llave, articulo))
+            Assert.Equal("", New WCFCatalogoAux().AXS_Insert(usuario.Llave, New TRegArticuloXSucursal With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Articulo_Id = articulo.Articulo_Id, .Activo = True}))
+            Assert.Equal("", New WCFCatalogoAux().AXB_Insert(usuario.Llave, New TRegArticuloXBodega With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Bodega_Id = bodegaId, .Articulo_Id = articulo.Articulo_Id, .Activo = True, .Existencia = 5}))
+            Dim ccId = Id(New WCFExpress().CallCenter_Insert(usuario.Llave, New TRegCallCenter With {.Emp_id = EmpOrden, .Nombre = "Call Center pedidos 19025", .Cadena_id = 1}))
 
-        Dim orden As New TRegExpOrden
-        orden.Initialize()
-        orden.Emp_Id = EmpOrden
-        orden.CallCenter_Id = ccId
-        orden.Suc_Id = sucursalId
-        orden.Cliente_Nombre = "Cliente 19025"
-        orden.Total = 20
-        orden.Pago_Tipo_Id = 1
-        orden.Pago_Tarjeta_Id = 1
-        orden.Pago_NumTarjeta = "4111"
-        orden.Orden_Tipo_Entrega = "EX"
-        orden.Ubicacion = New TRegExpOrdenUbicacion With {.ID = "733", .Nombre = "Casa", .Nivel1_Id = 1, .Nivel1_Nombre = "N1", .Nivel2_Id = 1, .Nivel2_Nombre = "N2",
-            .Nivel3_Id = 1, .Nivel3_Nombre = "N3", .Nivel4_Id = 1, .Nivel4_Nombre = "N4", .Referencia = "Frente al parque", .Ubicacion_Senas = "Porton verde",
-            .Color_Id = 1, .Color_Nombre = "Verde", .Ubicacion_Observaciones = "", .Localidad = "", .NumLocalidad = "", .Lado = ""}
-        orden.DetalleOrden = New List(Of TRegExpOrdenDetalle) From {New TRegExpOrdenDetalle With {.Articulo_Id = articulo.Articulo_Id, .Precio_Unitario = 10, .Cantidad = 2}}
-        Dim respuesta = New WELVAVEX.ControlBussness.TExpress().ExpOrden_Insert(usuario.Llave, orden)
-        Assert.Equal("0", respuesta.Respuesta_Codigo & respuesta.Respuesta_Mensaje)
+            Dim orden As New TRegExpOrden
+            orden.Initialize()
+            orden.Emp_Id = EmpOrden
+            orden.CallCenter_Id = ccId
+            orden.Suc_Id = sucursalId
+            orden.Cliente_Nombre = "Cliente 19025"
+            orden.Total = 20
+            orden.Pago_Tipo_Id = 1
+            orden.Pago_Tarjeta_Id = 1
+            orden.Pago_NumTarjeta = "4111"
+            orden.Orden_Tipo_Entrega = "EX"
+            orden.Ubicacion = New TRegExpOrdenUbicacion With {.ID = "733", .Nombre = "Casa", .Nivel1_Id = 1, .Nivel1_Nombre = "N1", .Nivel2_Id = 1, .Nivel2_Nombre = "N2",
+                .Nivel3_Id = 1, .Nivel3_Nombre = "N3", .Nivel4_Id = 1, .Nivel4_Nombre = "N4", .Referencia = "Frente al parque", .Ubicacion_Senas = "Porton verde",
+                .Color_Id = 1, .Color_Nombre = "Verde", .Ubicacion_Observaciones = "", .Localidad = "", .NumLocalidad = "", .Lado = ""}
+            orden.DetalleOrden = New List(Of TRegExpOrdenDetalle) From {New TRegExpOrdenDetalle With {.Articulo_Id = articulo.Articulo_Id, .Precio_Unitario = 10, .Cantidad = 2}}
+            Dim respuesta = New WELVAVEX.ControlBussness.TExpress().ExpOrden_Insert(usuario.Llave, orden)
+            Assert.Equal("0", respuesta.Respuesta_Codigo & respuesta.Respuesta_Mensaje)
 
-        Dim q As New TQuery(t.Conexion)
-        q.Selected(New TField("A", "Ubicacion_Id"))
-        q.From(New TFrom("Exp_Orden_Encabezado_Par", "A"))
-        q.Where(New TField("A", "Emp_Id"), 0, New TValue(EmpOrden))
-        q.Where(New TField("A", "CC_Id"), 0, New TValue(ccId))
-        q.Where(New TField("A", "Orden_Id"), 0, New TValue(respuesta.Orden_Id))
-        Assert.True(q.Open(), q.MSG_Error)
-        t.Conexion.Close()
-        Assert.Equal("EC0000000000733", CStr(q.Data.Rows(0)("Ubicacion_Id")))
+            Dim q As New TQuery(t.Conexion)
+            q.Selected(New TField("A", "Ubicacion_Id"))
+            q.From(New TFrom("Exp_Orden_Encabezado_Par", "A"))
+            q.Where(New TField("A", "Emp_Id"), 0, New TValue(EmpOrden))
+            q.Where(New TField("A", "CC_Id"), 0, New TValue(ccId))
+            q.Where(New TField("A", "Orden_Id"), 0, New TValue(respuesta.Orden_Id))
+            Assert.True(q.Open(), q.MSG_Error)
+            t.Conexion.Close()
+            Assert.Equal("EC0000000000733", CStr(q.Data.Rows(0)("Ubicacion_Id")))
+        Finally
+            Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+            For Each tabla In {"Seg_Sucursal_x_Usuario", "Seg_Sucursal_x_Rol"}
+                Dim del As New TDelete(t.Conexion) With {.Table = tabla}
+                del.Where(New TField("Emp_Id"), 0, New TValue(EmpOrden))
+                del.Where(New TField("Suc_Id"), 0, New TValue(sucursalId))
+                Assert.True(del.Execute(), del.MSG_Error)
+            Next
+            t.Conexion.Close()
+        End Try
     End Sub
 End Class
