@@ -135,9 +135,16 @@ namespace WELVAVEX.ControlBusiness.Tests
         {
             string vMarca = "pg" + Guid.NewGuid().ToString("N").Substring(0, 10);
             Assert.Equal("0", new TPlanilla().ParametrosGenerales_Guardar(_Llave, new TRegParametrosGenerales { UbicacionFotos = vMarca, Usuario_Modifica = "test" }));
-            TRegParametrosGenerales vGuardado = new TPlanilla().ParametrosGenerales_Listar(_Llave, new ParamFilter()).Single(p => p.UbicacionFotos == vMarca);
-            Assert.True(vGuardado.ID > 0);
-            Assert.Equal("", new TPlanilla().ParametrosGenerales_Eliminar(_Llave, vGuardado.ID));
+            int vId;
+            using (SqlConnection vConexion = new SqlConnection(Registro.Cadena))
+            {
+                vConexion.Open();
+                SqlCommand vComando = new SqlCommand("Select ID From PL_ParametrosGenerales Where UbicacionFotos = @p0", vConexion);
+                vComando.Parameters.AddWithValue("@p0", vMarca);
+                vId = Convert.ToInt32(vComando.ExecuteScalar());
+            }
+            Assert.Equal(vMarca, new TPlanilla().ParametrosGenerales_Consulta(_Llave, vId).UbicacionFotos);
+            Assert.Equal("", new TPlanilla().ParametrosGenerales_Eliminar(_Llave, vId));
         }
 
         [Fact]
