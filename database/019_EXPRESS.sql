@@ -499,9 +499,9 @@ GO
 -- TExpAnalisisTiemposPorOrdenPAR.Exp_Analiza_Tiempo_Ordenes_Par: the time analysis of one order, one
 -- row per stage (O order taken, D dispatch, F invoice, R route, T delivered) with when it entered and
 -- left the stage, how long it took, the stage's estimate (Exp_Tiempo) and the difference, plus the
--- order's totals row (Estatus 'Totales') the monitor reads. Times and spans are datetimes counted
--- from 1900-01-01, as the readers take them; a stage not reached yet (NULL, or 1900-01-01 as 019 TExpOrden
--- writes it) counts until now.
+-- order's totals row (Estatus 'Totales'), which the order's ListKey reads here and the monitor in
+-- Exp_Analisis_Tiempos_PAR. Times and spans are datetimes counted from 1900-01-01, as the readers take
+-- them; a stage not reached yet (NULL, or 1900-01-01 as 019 TExpOrden writes it) counts until now.
 CREATE PROCEDURE dbo.Exp_Analiza_Tiempo_Ordenes_Par @Emp_Id int, @CC_Id int, @Orden_Id int
 AS
 BEGIN
@@ -555,6 +555,15 @@ BEGIN
         Estimado = ISNULL((SELECT T.Tiempo_Maximo FROM Exp_Tiempo T WHERE T.Emp_id = @Emp_Id AND T.Estatus_Id = Exp_Analisis_Tiempos_Por_Orden_PAR.Estatus), @Base),
         Estimado_Cambio = ISNULL((SELECT T.Tiempo_Cambio FROM Exp_Tiempo T WHERE T.Emp_id = @Emp_Id AND T.Estatus_Id = Exp_Analisis_Tiempos_Por_Orden_PAR.Estatus), @Base)
     WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    INSERT INTO Exp_Analisis_Tiempos_Por_Orden_PAR (Emp_Id, CC_id, Suc_Id, Orden_Id, Estatus, Orden_Lista, Suc_Nombre, Entro, Salio, Duro,
+        Orden, Despacho, Factura, Ruta, Terminada, Duro_Orden, Duro_Despacho, Duro_Factura, Duro_Ruta, Estimado, Estimado_Cambio)
+    SELECT @Emp_Id, @CC_Id, ISNULL(@Suc_Id, 0), @Orden_Id, 'Totales', 6, @Suc_Nombre, @Orden, ISNULL(@Terminada, @Ahora),
+           DATEADD(second, DATEDIFF(second, @Orden, ISNULL(@Terminada, @Ahora)), @Base),
+           MAX(Orden), MAX(Despacho), MAX(Factura), MAX(Ruta), MAX(Terminada), MAX(Duro_Orden), MAX(Duro_Despacho), MAX(Duro_Factura), MAX(Duro_Ruta),
+           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado)), @Base),
+           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado_Cambio)), @Base)
+    FROM Exp_Analisis_Tiempos_Por_Orden_PAR
+    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
     UPDATE Exp_Analisis_Tiempos_Por_Orden_PAR
     SET Diferencia = DATEADD(second, DATEDIFF(second, Estimado, Duro), @Base),
         Retraso = CASE WHEN Estimado > @Base AND Duro > Estimado THEN 'SI' ELSE 'NO' END,
@@ -563,14 +572,10 @@ BEGIN
     WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
     INSERT INTO Exp_Analisis_Tiempos_PAR (Emp_Id, CC_id, Orden_Id, Suc_Id, Estatus, Ruta, Terminada, Duro, Estimado, Estimado_Cambio,
         Estado, Duro_Orden, Duro_Despacho, Duro_Factura, Duro_Ruta)
-    SELECT @Emp_Id, @CC_Id, @Orden_Id, ISNULL(@Suc_Id, 0), 'Totales', ISNULL(@Ruta, @Base), ISNULL(@Terminada, @Base),
-           DATEADD(second, DATEDIFF(second, @Orden, ISNULL(@Terminada, @Ahora)), @Base),
-           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado)), @Base),
-           DATEADD(second, SUM(DATEDIFF(second, @Base, Estimado_Cambio)), @Base),
-           CASE WHEN @Terminada IS NULL THEN 'En proceso' ELSE 'Terminada' END,
-           MAX(Duro_Orden), MAX(Duro_Despacho), MAX(Duro_Factura), MAX(Duro_Ruta)
+    SELECT @Emp_Id, @CC_Id, @Orden_Id, ISNULL(@Suc_Id, 0), 'Totales', Ruta, Terminada, Duro, Estimado, Estimado_Cambio,
+           CASE WHEN @Terminada IS NULL THEN 'En proceso' ELSE 'Terminada' END, Duro_Orden, Duro_Despacho, Duro_Factura, Duro_Ruta
     FROM Exp_Analisis_Tiempos_Por_Orden_PAR
-    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id
+    WHERE Emp_Id = @Emp_Id AND CC_id = @CC_Id AND Orden_Id = @Orden_Id AND Estatus = 'Totales'
 END
 GO
 

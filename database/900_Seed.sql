@@ -44,6 +44,11 @@ INSERT INTO Parametro_Sucursal (Emp_Id, Suc_Id, Parametro_Nombre, Parametro_Valo
 (1, 1, 'Ticket5_Pie', '', '2024-01-01'), (1, 1, 'Latitud', '0', '2024-01-01'), (1, 1, 'Longitud', '0', '2024-01-01'),
 (1, 1, 'Monto_Maximo_Acumulado', '0', '2024-01-01')
 GO
+-- Company 1's Express order statuses (019 EstatusEnum): the order's ListKey, its print and the order lists join them.
+INSERT INTO Exp_Estatus (Emp_Id, Estatus_Id, Estatus_Nombre) VALUES
+(1, 'B', 'Borrado'), (1, 'D', 'Despacho'), (1, 'E', 'En espera'), (1, 'F', 'Factura'), (1, 'I', 'Impresa'), (1, 'M', 'Modificando'),
+(1, 'O', 'Orden'), (1, 'P', 'Pospuesta'), (1, 'R', 'Ruta'), (1, 'T', 'Entregado'), (1, 'V', 'Venta')
+GO
 -- The invoice sub-document of company 1's tills when the branch does not issue e-invoices (type NA, below).
 INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica) VALUES (1, 1, 'Factura', 1, 'NA', 0)
 GO

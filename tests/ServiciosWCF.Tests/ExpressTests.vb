@@ -70,7 +70,7 @@ Public Class ExpressTests
     End Sub
 
     ' Express orders (in the seeded company, whose branches load): an order to an address the program numbers
-    ' "EC" + 13 digits is stored with that location.
+    ' "EC" + 13 digits is stored with that location, analysed and printed.
     <Fact>
     Public Sub Orden_SeGuardaConSuUbicacion()
         Const EmpOrden As Integer = 1
@@ -80,7 +80,8 @@ Public Class ExpressTests
         sucursal.Emp_Id = EmpOrden
         sucursal.Nombre = "Sucursal 19025"
         Dim sucursalId = Id(New WCFCatalogo().Sucursal_Insert(usuario, sucursal))
-        ' The branch leaves the seeded user's branches at the end (other tests read them).
+        Dim tiemposNuevos As New List(Of String)
+        ' The branch leaves the seeded user's branches at the end (other tests read them), the company the times it was given.
         Try
             Dim bodegaId = Id(New WCFCatalogo().Bodega_Insert(usuario.Llave, New TRegBodega With {.Emp_Id = EmpOrden, .Suc_Id = sucursalId, .Nombre = "Bodega 19025"}))
             Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
@@ -130,6 +131,19 @@ Public Class ExpressTests
             Assert.True(q.Open(), q.MSG_Error)
             t.Conexion.Close()
             Assert.Equal("EC0000000000733", CStr(q.Data.Rows(0)("Ubicacion_Id")))
+
+            ' Its time analysis starts at the order stage; the print (which reads the company's O/D/F/R times) moves it from O to I.
+            For Each estatus In {"O", "D", "F", "R"}
+                If New WCFExpress().Exp_Tiempo_ListKey(usuario.Llave, EmpOrden, estatus) Is Nothing Then
+                    Assert.Equal("", New WCFExpress().Exp_Tiempo_Insert(usuario.Llave, New TRegTiempo With {.Emp_id = EmpOrden, .Estatus_Id = estatus, .Nombre = estatus,
+                        .Maximo = New Date(1900, 1, 1, 0, 30, 0), .Cambio = New Date(1900, 1, 1, 0, 20, 0), .Fec_Actializacion = Now}))
+                    tiemposNuevos.Add(estatus)
+                End If
+            Next
+            Dim analisis = New WELVAVEX.ControlBussness.TExpress().Listar_AnalisisTiempoOrden(usuario.Llave, EmpOrden, ccId, respuesta.Orden_Id)
+            Assert.Equal("O", analisis(0).Estatus)
+            Assert.Equal("", New WELVAVEX.ControlBussness.TExpress().Exp_Orden_Encabezado_Par_Imprime(usuario.Llave, EmpOrden, ccId, respuesta.Orden_Id, sucursalId))
+            Assert.Equal("I", New WELVAVEX.ControlBussness.TExpress().Exp_Orden_Encabezado_Par_Detalle(usuario.Llave, EmpOrden, ccId, respuesta.Orden_Id).Estatus_id)
         Finally
             Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
             For Each tabla In {"Seg_Sucursal_x_Usuario", "Seg_Sucursal_x_Rol"}
@@ -139,6 +153,9 @@ Public Class ExpressTests
                 Assert.True(del.Execute(), del.MSG_Error)
             Next
             t.Conexion.Close()
+            For Each estatus In tiemposNuevos
+                Call New WCFExpress().Exp_Tiempo_Delete(usuario.Llave, EmpOrden, estatus)
+            Next
         End Try
     End Sub
 End Class

@@ -203,8 +203,9 @@ Public Class AnalisisTiemposTests
         Dim vEtapas = vAnalisis.Lista()
 
         Assert.NotNull(vEtapas)
-        ' Invoicing has not started: taking the order, dispatch and invoicing (still open) are listed.
-        Assert.Equal({"O", "D", "F"}, vEtapas.Select(Function(e) e.Estatus).ToArray())
+        ' Invoicing has not started: taking the order, dispatch and invoicing (still open) are listed, then the
+        ' totals row the order's ListKey joins.
+        Assert.Equal({"O", "D", "F", "Totales"}, vEtapas.Select(Function(e) e.Estatus).ToArray())
         Assert.Equal(TimeSpan.FromMinutes(5), vEtapas(0).DuroTS)
         Assert.Equal("NO", vEtapas(0).Retraso)
         Assert.Equal(TimeSpan.FromMinutes(40), vEtapas(1).DuroTS)
