@@ -2392,15 +2392,15 @@ CREATE TABLE Taller_Reparacion_Repuesto (
     Repuesto_Cantidad bigint NULL,
     Repuesto_Estado varchar(255) NULL,
     Repuesto_Fec_Actualizacion datetime NULL,
-    Repuesto_Fecha_Aplicado datetime NULL,
-    Repuesto_Costo float NULL,
-    Repuesto_Descuento float NULL,
-    Repuesto_Impuesto float NULL,
-    Repuesto_Servicio float NULL,
-    Repuesto_Precio float NULL,
-    Caja_Id int NULL,
-    Factura_Id bigint NULL,
-    Mov_Id int NULL
+    Repuesto_Fecha_Aplicado datetime NOT NULL DEFAULT '1900-01-01',
+    Repuesto_Costo float NOT NULL DEFAULT 0,
+    Repuesto_Descuento float NOT NULL DEFAULT 0,
+    Repuesto_Impuesto float NOT NULL DEFAULT 0,
+    Repuesto_Servicio float NOT NULL DEFAULT 0,
+    Repuesto_Precio float NOT NULL DEFAULT 0,
+    Caja_Id int NOT NULL DEFAULT 0,
+    Factura_Id bigint NOT NULL DEFAULT 0,
+    Mov_Id int NOT NULL DEFAULT 0
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TTallerTecnico.vb:33

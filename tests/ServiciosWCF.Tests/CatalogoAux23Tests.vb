@@ -240,7 +240,7 @@ Public Class CatalogoAux23Tests
         datos.Articulo_Id = "R" & datos.Reparacion_Id
         datos.Cantidad = 5
         Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Update(llave, datos))
-        Assert.Equal(5L, CLng(Escalar("Select Repuesto_Cantidad From Taller_Reparacion_Repuesto Where Emp_Id = @p0 And Reparacion_Id = @p1 And Repuesto_Id = 1", Emp, datos.Reparacion_Id)))
+        Assert.Equal(5L, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, datos.Reparacion_Id, 1).Cantidad)
     End Sub
 
     <Fact>
