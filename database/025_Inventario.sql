@@ -1315,6 +1315,102 @@ CREATE TABLE INV_Cola_Existencias_lote (
     SubDocumento_Id int NULL
 )
 GO
+-- INV_Cola_Existencias: the stock queue. Every stock change of a document is queued here (025 TColaInventario.Insert
+-- from movements, adjustments, pending invoices and counts; 020's invoices, returns and gifts), with Tipo_Operacion
+-- (TTipo_Operacion) telling what it changes: 0 the stock, 1 the stock in consignment, 2 the stock and the branch's
+-- average cost, 3 the cost alone, 4 a receipt: the stock and the average cost. Receipts of purchases are not queued:
+-- their *_Aplicar procedures apply them and write their movement rows to INV_Cola_Existencias_Histo themselves.
+CREATE TABLE INV_Cola_Existencias (
+    Emp_Id int NOT NULL,
+    Suc_Id int NOT NULL,
+    Bodega_Id int NOT NULL,
+    Caja_Id int NULL,
+    Articulo_Id varchar(50) NOT NULL,
+    Cola_Fecha datetime NOT NULL,
+    Tipo_Operacion int NULL,
+    Cola_Cantidad float NULL,
+    Cola_Costo_Bruto float NULL,
+    Cola_Descuento float NULL,
+    Cola_Porc_Descuento float NULL,
+    Cola_Pronto_Pago float NULL,
+    Cola_Porc_Pronto_Pago float NULL,
+    Cola_Costo_Neto float NULL,
+    Cola_Impuesto float NULL,
+    Cola_Porc_Impuesto float NULL,
+    Cola_Total float NULL,
+    Prov_Id int NULL,
+    Documento_Tipo varchar(10) NULL,
+    Documento_Id bigint NULL,
+    Suc_Id_Relacion int NULL,
+    Bodega_Id_Relacion int NULL,
+    Cola_Costo_Neto_Dolar float NULL,
+    Cola_Tipo_Cambio float NULL,
+    Cliente_Id bigint NULL,
+    Usuario_Id_Aplica int NULL,
+    Cola_id int NULL
+)
+GO
+-- INV_Cola_Existencias_Aplicar: applies the queued rows as they are queued, so that a caller reads the new stock at
+-- once: each row's quantity enters its warehouse's stock (a warehouse that doesn't hold the article yet gets its row),
+-- an entry that carries its cost (types 2 and 4) first averages the branch cost with the stock held, as the receipts
+-- do, a cost row (3) sets the branch cost and moves no stock; then the rows move to INV_Cola_Existencias_Histo, the
+-- movement rows the kardex reads (a cost row with no quantity). What is still queued (019's stock plus queue) is
+-- then nothing.
+CREATE TRIGGER dbo.INV_Cola_Existencias_Aplicar ON INV_Cola_Existencias AFTER INSERT AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido, AxB_Activo)
+    SELECT DISTINCT I.Emp_Id, I.Suc_Id, I.Bodega_Id, I.Articulo_Id, 0, 0, 1 FROM inserted I
+    WHERE ISNULL(I.Tipo_Operacion, 0) <> 3
+      AND NOT EXISTS (SELECT 1 FROM Articulo_X_Bodega B WHERE B.Emp_Id = I.Emp_Id AND B.Suc_Id = I.Suc_Id AND B.Bodega_Id = I.Bodega_Id AND B.Articulo_Id = I.Articulo_Id)
+    UPDATE Articulo_x_Sucursal SET
+        AxS_Costo_Actual = ISNULL((ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = Articulo_x_Sucursal.Emp_Id AND B.Suc_Id = Articulo_x_Sucursal.Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0) * ISNULL(AxS_Costo_Actual, 0)
+            + (SELECT SUM(I.Cola_Cantidad * ISNULL(I.Cola_Costo_Neto, 0)) FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND I.Tipo_Operacion IN (2, 4) AND I.Cola_Cantidad > 0))
+            / NULLIF(ISNULL((SELECT SUM(B.AxB_Existencia) FROM Articulo_X_Bodega B WHERE B.Emp_Id = Articulo_x_Sucursal.Emp_Id AND B.Suc_Id = Articulo_x_Sucursal.Suc_Id AND B.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND B.AxB_Existencia > 0), 0)
+            + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND I.Tipo_Operacion IN (2, 4) AND I.Cola_Cantidad > 0), 0), AxS_Costo_Actual)
+    WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id
+                  AND I.Tipo_Operacion IN (2, 4) AND I.Cola_Cantidad > 0)
+    UPDATE Articulo_x_Sucursal SET AxS_Costo_Actual = (SELECT MAX(I.Cola_Costo_Neto) FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id
+                                                         AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND I.Tipo_Operacion = 3)
+    WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND I.Tipo_Operacion = 3)
+    UPDATE Articulo_X_Bodega SET
+        AxB_Existencia = ISNULL(AxB_Existencia, 0) + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_Id = Articulo_X_Bodega.Emp_Id AND I.Suc_Id = Articulo_X_Bodega.Suc_Id
+                                                      AND I.Bodega_Id = Articulo_X_Bodega.Bodega_Id AND I.Articulo_Id = Articulo_X_Bodega.Articulo_Id AND ISNULL(I.Tipo_Operacion, 0) <> 3),
+        AxB_Fec_Actualizacion = GETDATE()
+    WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Articulo_X_Bodega.Emp_Id AND I.Suc_Id = Articulo_X_Bodega.Suc_Id AND I.Bodega_Id = Articulo_X_Bodega.Bodega_Id
+                  AND I.Articulo_Id = Articulo_X_Bodega.Articulo_Id AND ISNULL(I.Tipo_Operacion, 0) <> 3)
+    INSERT INTO INV_Cola_Existencias_Histo (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id)
+    SELECT Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, CASE WHEN Tipo_Operacion = 3 THEN 0 ELSE Cola_Cantidad END, Cola_Costo_Neto, Documento_Tipo, Documento_Id, Prov_Id
+    FROM inserted
+    DELETE FROM INV_Cola_Existencias
+    WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = INV_Cola_Existencias.Emp_Id AND I.Suc_Id = INV_Cola_Existencias.Suc_Id AND I.Bodega_Id = INV_Cola_Existencias.Bodega_Id
+                  AND I.Articulo_Id = INV_Cola_Existencias.Articulo_Id AND I.Cola_Fecha = INV_Cola_Existencias.Cola_Fecha)
+END
+GO
+-- INV_Cola_Existencias_Lote_Aplicar: applies the queued lot rows to the lot's stock in the warehouse (AxL_Existencia, and
+-- Lote_Existencia, which the web lot lookup reads; a lot the warehouse doesn't hold yet gets its row, with its expiry
+-- date); a cost row moves no stock. The rows stay: P_Consulta_Inv_Cola_Existencias_Lote reads them as the lot's
+-- movements, and nothing reads this queue as pending.
+CREATE TRIGGER dbo.INV_Cola_Existencias_Lote_Aplicar ON INV_Cola_Existencias_lote AFTER INSERT AS
+BEGIN
+    SET NOCOUNT ON;
+    INSERT INTO Articulo_x_Bodega_x_Lote (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Lote_Numero, AxL_Existencia, Lote_Existencia, Lote_Fecha_Vencimiento)
+    SELECT I.Emp_id, I.Suc_id, I.Bodega_id, I.Articulo_Id, I.Lote_Numero, 0, 0, MAX(I.Articulo_Fecha_Vence) FROM inserted I
+    WHERE ISNULL(I.Tipo_Operacion, '0') <> '3'
+      AND NOT EXISTS (SELECT 1 FROM Articulo_x_Bodega_x_Lote L WHERE L.Emp_Id = I.Emp_id AND L.Suc_Id = I.Suc_id AND L.Bodega_Id = I.Bodega_id
+                      AND L.Articulo_Id = I.Articulo_Id AND L.Lote_Numero = I.Lote_Numero)
+    GROUP BY I.Emp_id, I.Suc_id, I.Bodega_id, I.Articulo_Id, I.Lote_Numero
+    UPDATE Articulo_x_Bodega_x_Lote SET
+        AxL_Existencia = ISNULL(AxL_Existencia, 0) + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_id = Articulo_x_Bodega_x_Lote.Emp_Id AND I.Suc_id = Articulo_x_Bodega_x_Lote.Suc_Id
+            AND I.Bodega_id = Articulo_x_Bodega_x_Lote.Bodega_Id AND I.Articulo_Id = Articulo_x_Bodega_x_Lote.Articulo_Id AND I.Lote_Numero = Articulo_x_Bodega_x_Lote.Lote_Numero
+            AND ISNULL(I.Tipo_Operacion, '0') <> '3'),
+        Lote_Existencia = ISNULL(Lote_Existencia, 0) + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_id = Articulo_x_Bodega_x_Lote.Emp_Id AND I.Suc_id = Articulo_x_Bodega_x_Lote.Suc_Id
+            AND I.Bodega_id = Articulo_x_Bodega_x_Lote.Bodega_Id AND I.Articulo_Id = Articulo_x_Bodega_x_Lote.Articulo_Id AND I.Lote_Numero = Articulo_x_Bodega_x_Lote.Lote_Numero
+            AND ISNULL(I.Tipo_Operacion, '0') <> '3')
+    WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_id = Articulo_x_Bodega_x_Lote.Emp_Id AND I.Suc_id = Articulo_x_Bodega_x_Lote.Suc_Id AND I.Bodega_id = Articulo_x_Bodega_x_Lote.Bodega_Id
+                  AND I.Articulo_Id = Articulo_x_Bodega_x_Lote.Articulo_Id AND I.Lote_Numero = Articulo_x_Bodega_x_Lote.Lote_Numero AND ISNULL(I.Tipo_Operacion, '0') <> '3')
+END
+GO
 -- Inv_Cola_Picking: first read at TCola_Picking_Impresor.vb.
 CREATE TABLE Inv_Cola_Picking (
     Caja_id int NULL,

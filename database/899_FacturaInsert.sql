@@ -1,7 +1,7 @@
 -- Create invoice (WCFFacturacion.Factura_Insert -> 015 TFacturacion.Factura_Insert -> 020 TFactura.Insert).
 -- 021 creates Ticket_Encabezado, Ticket_Detalle and Ticket_Forma_Pago with the columns e-invoicing reads;
 -- here they get the rest of the columns TFactura.Insertar_Encabezado, Insertar_Detalle and Insertar_FormaPago
--- write, and the stock queue 025 TColaInventario.Insert writes for each sold line.
+-- write (the stock queue that 025 TColaInventario.Insert writes for each sold line stands in 025).
 -- Named 899 (not 015) so it runs after 021 and 025, which create the tables it alters: the scripts run in name order.
 
 ALTER TABLE Ticket_Encabezado ADD Tipo_Id int NULL
@@ -281,34 +281,4 @@ GO
 ALTER TABLE Ticket_Forma_Pago ADD Autorizador_Id int NULL
 GO
 ALTER TABLE Ticket_Forma_Pago ADD Tarjeta_Impuesto float NULL
-GO
-CREATE TABLE INV_Cola_Existencias (
-    Emp_Id int NOT NULL,
-    Suc_Id int NOT NULL,
-    Bodega_Id int NOT NULL,
-    Caja_Id int NULL,
-    Articulo_Id varchar(50) NOT NULL,
-    Cola_Fecha datetime NOT NULL,
-    Tipo_Operacion int NULL,
-    Cola_Cantidad float NULL,
-    Cola_Costo_Bruto float NULL,
-    Cola_Descuento float NULL,
-    Cola_Porc_Descuento float NULL,
-    Cola_Pronto_Pago float NULL,
-    Cola_Porc_Pronto_Pago float NULL,
-    Cola_Costo_Neto float NULL,
-    Cola_Impuesto float NULL,
-    Cola_Porc_Impuesto float NULL,
-    Cola_Total float NULL,
-    Prov_Id int NULL,
-    Documento_Tipo varchar(10) NULL,
-    Documento_Id bigint NULL,
-    Suc_Id_Relacion int NULL,
-    Bodega_Id_Relacion int NULL,
-    Cola_Costo_Neto_Dolar float NULL,
-    Cola_Tipo_Cambio float NULL,
-    Cliente_Id bigint NULL,
-    Usuario_Id_Aplica int NULL,
-    Cola_id int NULL
-)
 GO

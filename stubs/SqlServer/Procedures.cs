@@ -4,8 +4,9 @@
 // RAISERROR/THROW, and any other statement as a batch statement (results go to the client; INSERT ... EXEC inserts them).
 // Variables are held as literals and put in place of @name, as sp_executesql's parameters are. CREATE FUNCTION makes a
 // PostgreSQL function: an inline table function (RETURNS TABLE AS RETURN SELECT) a LANGUAGE sql one, a scalar function
-// (RETURNS type AS BEGIN ... END) a plpgsql one. EXEC (@sql) and sp_executesql run their text. Not SQL Server: no cursors,
-// temporary tables or table variables.
+// (RETURNS type AS BEGIN ... END) a plpgsql one; CREATE TRIGGER ... AFTER INSERT a statement trigger running its body as
+// one, over the inserted rows as the transition table inserted. EXEC (@sql) and sp_executesql run their text. Not SQL
+// Server: no cursors, temporary tables or table variables.
 using System.Text;
 using Npgsql;
 
@@ -32,7 +33,7 @@ sealed class Routine
     {
         var words = t.Where(x => x.Kind != K.Space).Take(4).Select(x => x.Text.ToLowerInvariant()).ToList();
         int at = words.Count > 0 && words[0] == "create" && words.Count > 2 && words[1] == "or" ? 3 : 1;
-        kind = words.Count > at && (words[0] is "create" or "alter") ? words[at] switch { "proc" or "procedure" => "procedure", "function" => "function", _ => null } : null;
+        kind = words.Count > at && (words[0] is "create" or "alter") ? words[at] switch { "proc" or "procedure" => "procedure", "function" => "function", "trigger" => "trigger", _ => null } : null;
         return kind != null;
     }
 
@@ -278,6 +279,7 @@ sealed partial class Session
     // CREATE/ALTER PROCEDURE|FUNCTION: keeps the procedure, makes the function in PostgreSQL
     void CreateRoutine(List<Tok> t, TdsWriter w, byte doneToken)
     {
+        if (Routine.Defines(t, out string kind) && kind == "trigger") { CreateTrigger(t); Tds.WriteDone(w, doneToken, 0x01, 0); return; }
         var routine = Routine.Parse(t);
         string text = Translator.Text(t);
         if (routine.Kind == "function") CreateFunction(routine);
@@ -618,6 +620,23 @@ sealed partial class Session
         }
         using (var drop = new NpgsqlCommand($"DROP FUNCTION IF EXISTS {r.Name}", pg)) drop.ExecuteNonQuery();
         using var create = new NpgsqlCommand(sql, pg);
+        create.ExecuteNonQuery();
+    }
+
+    // CREATE TRIGGER name ON table AFTER INSERT AS body: a statement trigger whose transition table is named inserted, running
+    // the body as a plpgsql function
+    void CreateTrigger(List<Tok> t)
+    {
+        var words = t.Where(x => x.Kind != K.Space).ToList();
+        int on = words.FindIndex(x => x.Is("on")), asAt = words.FindIndex(x => x.Is("as"));
+        if (on < 0 || asAt != on + 4 || !words[on + 2].IsAny("after", "for") || !words[on + 3].Is("insert"))
+            throw new SqlServerError(50000, "Only CREATE TRIGGER name ON table AFTER INSERT AS ... is supported.");
+        string name = words[on - 1].Text.Trim('"').ToLowerInvariant(), table = words[on + 1].Text.Trim('"').ToLowerInvariant();
+        var declarations = new StringBuilder();
+        var code = new StringBuilder();
+        Plpgsql(BodyParser.Parse(t.Skip(t.IndexOf(words[asAt]) + 1).ToList()), declarations, code);
+        using var create = new NpgsqlCommand($"CREATE OR REPLACE FUNCTION {name}() RETURNS trigger LANGUAGE plpgsql AS $fn$\nDECLARE {declarations}\nBEGIN\n{code}\nRETURN NULL;\nEND $fn$;\n"
+            + $"DROP TRIGGER IF EXISTS {name} ON {table};\nCREATE TRIGGER {name} AFTER INSERT ON {table} REFERENCING NEW TABLE AS inserted FOR EACH STATEMENT EXECUTE FUNCTION {name}()", pg);
         create.ExecuteNonQuery();
     }
 

@@ -8,7 +8,7 @@ Imports WELVAVEX.AccesoTablas
 ''' site creates it, with a token from the seeded login. Company 23500 is this test's own.
 ''' </summary>
 Public Class FacturaInsertTests
-    Implements IClassFixture(Of RegistroFacturacion)
+    Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroInventario)
 
     Private Shared Function Token() As String
         Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
@@ -76,12 +76,13 @@ Public Class FacturaInsertTests
     End Function
 
     ' Create invoice: a cash sale of one line is saved with its header, line and payment, and the
-    ' line's quantity leaves stock through the inventory queue.
+    ' line's quantity leaves the warehouse's stock through the inventory queue.
     <Fact>
     Public Sub FacturaInsert_GuardaEncabezadoLineaPagoYSalidaDeInventario()
-        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias"}
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Forma_Pago", "Ticket_Cola_Acumulados", "INV_Cola_Existencias", "Articulo_X_Bodega"}
             Escalar("Delete From " & vTabla & " Where Emp_Id = 23500")
         Next
+        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(Token(), New TRegArticuloXBodega With {.Emp_Id = 23500, .Suc_Id = 1, .Bodega_Id = 3, .Articulo_Id = "A-23500", .Existencia = 10, .Activo = True}))
         Dim vDatos = Venta(23500, 77L, 4)
         Dim vRespuesta = New WCFFacturacion().Factura_Insert(Token(), vDatos)
         Assert.True(vRespuesta = "", vRespuesta)
@@ -89,7 +90,7 @@ Public Class FacturaInsertTests
         Assert.Equal(113.0, CDbl(Escalar("Select Factura_Total From Ticket_Encabezado Where Emp_Id = 23500 And Factura_Id = 77")))
         Assert.Equal(50.0, CDbl(Escalar("Select Detalle_Precio_Unitario From Ticket_Detalle Where Emp_Id = 23500 And Factura_Id = 77 And Detalle_Id = 1")))
         Assert.Equal(113.0, CDbl(Escalar("Select Pago_Total From Ticket_Forma_Pago Where Emp_Id = 23500 And Ticket_Id = 77")))
-        Assert.Equal(-2.0, CDbl(Escalar("Select Cola_Cantidad From INV_Cola_Existencias Where Emp_Id = 23500 And Articulo_Id = 'A-23500'")))
+        Assert.Equal(8.0, CDbl(Escalar("Select AxB_Existencia From Articulo_X_Bodega Where Emp_Id = 23500 And Bodega_Id = 3 And Articulo_Id = 'A-23500'")))
     End Sub
 
     ' Close the till: the till is opened, a sale is made under its closing, the closing (X) totals the

@@ -142,4 +142,44 @@ Public Class InventarioJobsTests
         Escalar("Insert Into Orden_Exterior_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Orden_Estado) Values (2217, 1, 5, 2, 3, 'AN')")
         Assert.Equal("La Orden de Compra Exterior 5 fue anulada por otro usuario.", New WCFInventario().Orden_Exterior_Anular(Token(), 2217, 1, 2, 5, 1))
     End Sub
+    ' Stock adjustments: an applied adjustment (type 1) moves the warehouse's stock by its lines at once (its queued rows
+    ' are applied as they are queued).
+    <Fact>
+    Public Sub Movimiento_AjusteAplicadoMueveLaExistencia()
+        Dim vLlave = Token()
+        Dim vArticulo As New TRegArticulo
+        vArticulo.Initialize()
+        vArticulo.Emp_Id = 2218
+        vArticulo.Articulo_Id = "A2218-" & New Random().Next(100000, 999999)
+        vArticulo.Nombre = "Ajustado 2218"
+        vArticulo.Articulo_Nuevo_Eco_FecInicial = Today
+        vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.Equal("ID:" & vArticulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(vLlave, vArticulo))
+        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(vLlave, New TRegArticuloXBodega With {.Emp_Id = 2218, .Suc_Id = 1, .Bodega_Id = 2, .Articulo_Id = vArticulo.Articulo_Id, .Existencia = 35, .Activo = True}))
+        Dim vValores As New Dictionary(Of String, Object) From {
+            {"Emp_Id", 2218}, {"Suc_Id", 1}, {"Bodega_Id", 2}, {"Mov_Id", 0}, {"Tipo_Id", 1}, {"Usuario_Id", 1}, {"Suc_Destino", 0}, {"Bodega_Destino", 0},
+            {"Mov_Tipo_Ajuste", 1}, {"Mov_Fecha", Today}, {"Mov_Fecha_Aplicado", Today}, {"Mov_Fecha_Anulado", Today}, {"Mov_Fecha_Despachado", Today},
+            {"Mov_Fecha_Impreso", Today}, {"Mov_Fecha_Ingreso", Today}, {"Mov_Fecha_Recibido", Today}, {"Mov_Subtotal", 40.0}, {"Mov_Total", 40.0},
+            {"Mov_Precio_Total", 60.0}, {"Mov_Comentario", "Ajuste"}, {"Mov_Estado", "GU"}, {"Mov_Utilizado", False}, {"Mov_Interbodega", False},
+            {"Mov_Aplicar_Consignacion", False}, {"Mov_Usuario_Aplica", 1}, {"Mov_Usuario_Anula", 0}, {"Mov_Usuario_Recibe", 0}}
+        Dim vDetalle As New Dictionary(Of String, Object) From {
+            {"Articulo_Id", vArticulo.Articulo_Id}, {"Detalle_Fecha", Today}, {"Detalle_Bulto", 0.0}, {"Detalle_Cantidad", 4.0}, {"Detalle_Cantidad_Consignacion", 0.0},
+            {"Detalle_Cantidad_Firme", 4.0}, {"Detalle_Costo_Bruto_Unitario", 10.0}, {"Detalle_Costo_Unitario", 10.0}, {"Detalle_Precio_Unitario", 15.0},
+            {"Detalle_SubTotal", 40.0}, {"Detalle_Costo_Unitario_Ant", 10.0}, {"Detalle_Costo_Bruto_Anterior", 10.0}, {"Detalle_Estado", "GU"}}
+        Dim vMovimiento As New Data.DataSet
+        For Each vTabla In {vValores, vDetalle}
+            Dim vDatos As New Data.DataTable(If(vTabla Is vValores, "Encabezado", "Detalle"))
+            For Each vValor In vTabla
+                vDatos.Columns.Add(vValor.Key, vValor.Value.GetType())
+            Next
+            vDatos.Rows.Add(vTabla.Values.ToArray())
+            vMovimiento.Tables.Add(vDatos)
+        Next
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Movimiento_Insert(vLlave, vMovimiento)
+        Assert.StartsWith("ID:", vRespuesta)
+        vMovimiento.Tables("Encabezado").Rows(0)("Mov_Id") = CInt(vRespuesta.Substring(3))
+        Assert.Equal("", vServicio.Movimiento_Aplicar(vLlave, vMovimiento))
+        Assert.Equal(39.0, New WCFCatalogoAux().AXB_ListKey(vLlave, 2218, 1, 2, vArticulo.Articulo_Id).Existencia)
+    End Sub
 End Class
