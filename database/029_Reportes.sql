@@ -969,8 +969,9 @@ BEGIN
 END
 GO
 -- Stock card: the applied (AP) or received (RE) inventory movements, in or out as their type adds or takes
--- stock, the entry of a received transfer at its destination, and the sold lines of each article and
--- warehouse in the range, in date order.
+-- stock, the entry of a received transfer at its destination, the applied receipts of purchases and returns to
+-- suppliers (the movement rows their procedures write), and the sold lines of each article and warehouse in the
+-- range, in date order.
 CREATE PROCEDURE dbo.Rep_Inv_Kardex @Emp_Id int, @Sucursales varchar(max), @Bodegas varchar(max), @Articulos varchar(max), @Fecha_Inicio datetime, @Fecha_Fin datetime AS
 BEGIN
     SET NOCOUNT ON;
@@ -991,6 +992,11 @@ BEGIN
           JOIN Mov_Inventario_Detalle D ON D.Emp_Id = H.Emp_Id AND D.Suc_Id = H.Suc_Id AND D.Bodega_Id = H.Bodega_Id AND D.Mov_Id = H.Mov_Id
           JOIN Tipo_Mov_Inventario T ON T.Emp_Id = H.Emp_Id AND T.Tipo_Id = H.Tipo_Id
           WHERE H.Mov_Estado = 'RE' AND H.Bodega_Destino IS NOT NULL
+          UNION ALL
+          SELECT C.Emp_Id, C.Suc_Id, C.Bodega_Id, C.Articulo_Id, C.Cola_Fecha, C.Documento_Tipo, C.Documento_Id,
+                 CASE WHEN C.Documento_Tipo = 'DEV' THEN 'DEVOLUCION' ELSE 'COMPRA' END, CASE WHEN C.Cola_Cantidad > 0 THEN C.Cola_Cantidad ELSE 0 END,
+                 CASE WHEN C.Cola_Cantidad < 0 THEN -C.Cola_Cantidad ELSE 0 END, C.Cola_Costo_Neto
+          FROM INV_Cola_Existencias_Histo C WHERE C.Documento_Tipo IN ('LOC', 'EXT', 'CED', 'DEV')
           UNION ALL
           SELECT V.Emp_Id, V.Suc_Id, V.Bodega_Id, V.Articulo_Id, E.Factura_Fecha, 'FAC', E.Factura_Id, 'VENTA', 0, V.Detalle_Cantidad, V.Detalle_Costo_Unitario
           FROM (SELECT Emp_Id, Suc_Id, Caja_Id, TipoDoc_Id, Factura_Id, Bodega_Id, Articulo_Id, Detalle_Cantidad, Detalle_Costo_Unitario FROM Factura_Detalle
