@@ -118,7 +118,6 @@ GO
 CREATE TABLE Articulo_x_Proveedor_Agencia (
     AxPA_Impuesto_Especifico float NULL,
     AxPA_Monto_Estiba float NULL,
-    Cotizacion_Cliente varchar(255) NULL,
     Emp_Id int NOT NULL,
     Articulo_Id varchar(50) NOT NULL,
     Prov_Id int NOT NULL,

@@ -401,7 +401,7 @@ Public Class TCotizacion
     ''' <summary>
     ''' Builds quote lines from prefactura lines. Article data comes from Articulo, stock from
     ''' Articulo_x_Bodega at pPedidoWeb's branch, and price from the Articulo_x_Proveedor_Agencia
-    ''' row for the given client, agency and article.
+    ''' row for the given client (the supplier, Prov_Id), agency and article.
     ''' </summary>
     Private Function Llenar_Detalle_Cotizacion(ByRef pDetalle As DataTable, pCotizacion_Telefonos As DataTable, _
                                                pImpuestos As DataTable, pPedidoWeb As WELVAVEX.Catalogos.TArchivo, _
@@ -473,7 +473,7 @@ Public Class TCotizacion
 
                     _SQL.From(New TFrom("Articulo_x_Proveedor_Agencia", True))
                     _SQL.Where(New TField("Emp_Id"), 0, New TValue(Col.Emp_Id))
-                    _SQL.Where(New TField("Cotizacion_Cliente"), 0, New TValue(pCotizacion_Cliente))
+                    _SQL.Where(New TField("Prov_Id"), 0, New TValue(pCotizacion_Cliente))
                     _SQL.Where(New TField("Agencia_Id"), 0, New TValue(pAgenciaCotizacion_Cliente))
                     _SQL.Where(New TField("Articulo_Id"), 0, New TValue(lnPrefactura("Articulo_Id")))
 
@@ -1229,7 +1229,7 @@ Public Class TCotizacion
             ' This reads from Encabezado row 0, so the header must be loaded before this method
             ' runs.
             SQL.Where(New TField("C", "Agencia_Id"), 0, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
-            SQL.Where(New TField("C", "Cotizacion_Cliente"), 0, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Cotizacion_Cliente")))
+            SQL.Where(New TField("C", "Prov_Id"), 0, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Cotizacion_Cliente")))
 
             If SQL.Open Then
                 SQL.Data.TableName = "Detalle"

@@ -13,14 +13,14 @@ Public Class CotizacionTests
     Private Const Emp As Integer = 19070
 
     ''' <summary>A quotation of company 19070 with two lines (one without quantity), through WCFExpress; its id.</summary>
-    Private Function Insertar(llave As String, Optional empresa As Integer = Emp) As Integer
+    Private Function Insertar(llave As String, Optional empresa As Integer = Emp, Optional cliente As String = "Cliente 19070", Optional agenciaId As Integer = 1) As Integer
         Dim datos As New DataSet
         Dim encabezado = datos.Tables.Add("Encabezado")
         For Each columna In {"Emp_Id", "CC_id", "Suc_Id", "Cotizacion_Precio_total", "Cotizacion_Cliente", "Cotizacion_Contacto",
                              "Cotizacion_Direccion", "Cotizacion_Email", "Cotizacion_Telefono", "Cotizacion_Usuario", "Cotizacion_Fec_ingreso", "Agencia_Id"}
             encabezado.Columns.Add(columna, GetType(Object))
         Next
-        encabezado.Rows.Add(empresa, 1, 1, 300.0, "Cliente 19070", "Contacto", "Direccion", "c@x.com", "5555", "admin", Today, 1)
+        encabezado.Rows.Add(empresa, 1, 1, 300.0, cliente, "Contacto", "Direccion", "c@x.com", "5555", "admin", Today, agenciaId)
         Dim detalle = datos.Tables.Add("Detalle")
         For Each columna In {"Articulo_Id", "Cotizacion_cantidad", "Cotizacion_Precio"}
             detalle.Columns.Add(columna, GetType(Object))
@@ -82,10 +82,19 @@ Public Class CotizacionTests
         Dim agencia As New TRegProveedorAgencia With {.Emp_Id = empId, .Prov_Id = CInt(proveedor.Substring(3)), .Nombre = "Agencia 19070", .Email = "agencia19070@example.com"}
         Dim agenciaId = New WCFCatalogoAux3().Sucursal_Proveedor_Insert(llave, agencia)
         Assert.StartsWith("ID:", agenciaId)
-        Dim cotizacionId = Insertar(llave, empId)
+        ' The quotation's client is the supplier: its lines are read with the article's price at that supplier's agency.
+        Dim articulo As New TRegArticulo
+        articulo.Initialize()
+        articulo.Emp_Id = empId
+        articulo.Articulo_Id = "CAFE-19070"
+        articulo.Nombre = "Cafe 19070"
+        Assert.Equal("ID:CAFE-19070", New WCFCatalogo().Articulo_Insert(llave, articulo))
+        Assert.Equal("", New WCFCatalogoAux3().Articulo_x_Proveedor_Agencia_Insert(llave, New TRegArticuloXProveedorAgencia With {
+            .Emp_Id = empId, .Articulo_Id = "CAFE-19070", .Prov_Id = agencia.Prov_Id, .Agencia_Id = CInt(agenciaId.Substring(3)), .Costo = 100}))
+        Dim cotizacionId = Insertar(llave, empId, CStr(agencia.Prov_Id), CInt(agenciaId.Substring(3)))
         Dim datos = New WCFExpress().Cotizacion_ListKey(llave, empId, 1, 0, cotizacionId)
-        ' The header's agency filters its lines: the detail is read with it.
-        Assert.NotNull(datos.Tables("Detalle"))
+        Dim linea = Assert.Single(datos.Tables("Detalle").Rows.Cast(Of DataRow))
+        Assert.Equal({"CAFE-19070", "Cafe 19070"}, {CStr(linea("Articulo_Id")), CStr(linea("Articulo_Nombre"))})
         ' The caller adds the totals it shows to the header it sends.
         datos.Tables("Encabezado").Columns.Add("Cotizacion_Impuesto", GetType(Double), "39")
         datos.Tables("Encabezado").Columns.Add("Cotizacion_Costo_Neto", GetType(Double), "339")
