@@ -40,6 +40,11 @@ for name in $(sed -n '/^Public Enum GalvoVel/,/^End Enum/s/^ *\([A-Za-z_0-9]*\) 
   mkdir -p "$key"
   printf '<values><value name="Conexion" type="string">%s</value><value name="Tipo" type="string">MSSQL</value></values>\n' "$value" >"$key/values.xml"
 done
+# The synchronizer's connection (010 CrearObjetoConexion: HKLM\Software\CyvoDor\Sincronizador), through which the
+# catalogs' delete log (011 TBitacoraSQL) writes.
+key="$MONO_REGISTRY_PATH/LocalMachine/software/cyvodor/sincronizador"
+mkdir -p "$key"
+printf '<values><value name="Conexion" type="string">%s</value><value name="Tipo" type="string">MSSQL</value></values>\n' "$value" >"$key/values.xml"
 
 # what this script started last time
 for f in fastcgi.pid nginx.pid; do

@@ -12,8 +12,9 @@ Imports ServiciosWCF
 Public Class RegistroCatalogo
     Public Sub New()
         Dim carpeta = Path.Combine(Path.GetTempPath(), "serviciowcf-tests-" & Process.GetCurrentProcess().Id)
-        For Each sistema In {"maestro", "erp", "inventarios", "bancos"}
-            Dim llave = Path.Combine(carpeta, "LocalMachine", "software", "cyvodor", "config", sistema)
+        ' Sincronizador: the synchronizer's connection, through which the catalogs' deletes are logged.
+        For Each sistema In {"config/maestro", "config/erp", "config/inventarios", "config/bancos", "sincronizador"}
+            Dim llave = Path.Combine(carpeta, "LocalMachine", "software", "cyvodor", sistema)
             Directory.CreateDirectory(llave)
             If File.Exists(Path.Combine(llave, "values.xml")) Then Continue For
             Dim temporal = Path.Combine(llave, Guid.NewGuid.ToString("N"))
@@ -47,6 +48,17 @@ Public Class CatalogoTests
         Assert.StartsWith("ID:", respuesta)
         Return CInt(respuesta.Substring(3))
     End Function
+
+    ' Branches: one the site made is deleted (its links, parameters and row, the deletes logged for the synchronizer).
+    <Fact>
+    Public Sub Sucursal_SeBorra()
+        Dim usuario = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0)
+        Dim empId = Id(New WCFCatalogo().Empresa_Insert(usuario.Llave, New TRegEmpresa With {.Nombre = "Empresa 15"}, usuario))
+        Dim sucursalId = Id(New WCFCatalogo().Sucursal_Insert(usuario, New TRegSucursal With {.Emp_Id = empId, .Nombre = "Tienda 15", .Email = "t15@example.com", .Fec_Apertura = Today}))
+        Assert.NotNull(New WCFCatalogo().Sucursal_ListKey(usuario.Llave, empId, sucursalId))
+        Assert.Equal("", New WCFCatalogo().Sucursal_Delete(usuario.Llave, empId, sucursalId))
+        Assert.Null(New WCFCatalogo().Sucursal_ListKey(usuario.Llave, empId, sucursalId))
+    End Sub
 
     ' Reference catalogs: a bank of a currency; the bank list (Bancos_ListaFAS, TBancos) shows it.
     <Fact>
