@@ -116,6 +116,7 @@ Partial Public Class TFactura
                 .Selected(New TField("FDS", "Servicio_Agencia", "Agencia"))
                 .Selected(New TField("FDS", "Servicio_Nombre", "Servicio"))
                 .Selected(New TField("FDS", "FechaTransaccion", "Fecha"))
+                .Selected(New TField("V", "Vendedor_Id", "IdVendedor"))
                 .Selected(New TField("V", "Vendedor_Nombre_Completo", "Vendedor"))
                 .Selected(New TField("FDS", "Mensaje", "Documento"))
                 .Selected(New TField("FDS", "pReferencia", "Telefono"))

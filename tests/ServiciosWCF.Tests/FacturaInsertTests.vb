@@ -27,7 +27,7 @@ Public Class FacturaInsertTests
 
     ' A one-row table as the point of sale sends it: the columns named in pCeros hold 0, those in
     ' pTextos hold "", then pairs of column name and value.
-    Private Shared Function Tabla(pNombre As String, pCeros As String, pTextos As String, ParamArray pPares() As Object) As DataTable
+    Friend Shared Function Tabla(pNombre As String, pCeros As String, pTextos As String, ParamArray pPares() As Object) As DataTable
         Dim vValores As New List(Of Object)(pPares)
         For Each vColumna In pCeros.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             vValores.AddRange({vColumna, 0})
