@@ -187,10 +187,10 @@ CREATE TABLE SubDocumento (
     Emp_Id int NOT NULL,
     SubDoc_Id int NOT NULL,
     SubDoc_Nombre varchar(100) NULL,
-    Doc_Id int NULL,
+    Doc_Id int NOT NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NULL,
     SubDoc_EsFacturaElectronica bit NULL,
-    Consecutivo int NULL,
+    Consecutivo int NULL DEFAULT 0,
     SubDoc_Comportamiento varchar(255) NULL,
     SubDoc_Control_Resolucion bit NULL,
     SubDoc_DevuelveFP varchar(255) NULL,
@@ -199,7 +199,7 @@ CREATE TABLE SubDocumento (
     SubDoc_Id_Referencia bigint NULL,
     SubDoc_Solicita_Identificacion_Monto float NULL,
     SubDoc_Solicita_Identificacion_PV varchar(255) NULL,
-    PRIMARY KEY (Emp_Id, SubDoc_Id)
+    PRIMARY KEY (Emp_Id, Doc_Id, SubDoc_Id)
 )
 GO
 CREATE TABLE Articulo_Sugerido (

@@ -329,7 +329,7 @@ CREATE TABLE Factura_Devolucion (
     Factura_Numero int NULL,
     Serie_id_Factura varchar(255) NULL,
     Factura_Folio_Electronico varchar(255) NULL,
-    Factura_SubDoc_Tipo_Consecutivo int NULL,
+    Factura_SubDoc_Tipo_Consecutivo varchar(255) NULL,
     SubDoc_id int NULL,
     Devolucion_Numero int NULL,
     Serie_id int NULL,

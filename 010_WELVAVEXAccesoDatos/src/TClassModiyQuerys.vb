@@ -14,6 +14,10 @@ Public Class TInsert
     Public Overridable Sub Into(ByVal pCampo As String, ByVal Exp As TExpSimples)
         _InsertInto.Add(New TInto(pCampo, Exp))
     End Sub
+    ' A plain value (Into("Col", rw("Col"))) goes in as the TValue it stands for; an expression held as Object as it is.
+    Public Overridable Sub Into(ByVal pCampo As String, ByVal pValue As Object)
+        Into(pCampo, If(TryCast(pValue, TExpSimples), New TValue(pValue)))
+    End Sub
 
     Public Overrides Sub Genere_Query()
         Dim Rta As Boolean = True
