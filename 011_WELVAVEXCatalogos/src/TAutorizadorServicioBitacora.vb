@@ -53,7 +53,7 @@ Public Class TAutorizadorServicioBitacora
             Ins.Into("Bitacora_Origen", New TValue(_Cols.Origen_Transaccion))
             Ins.Into("Bitacora_Fecha_Respuesta_Autorizador", New TValue(_Cols.Fecha_Respuesta_Autorizador))
             ' Bitacora_Id is read back only after a successful insert, through @@identity on the
-            ' same connection. Modify and ListKey both locate the row by that id.
+            ' same connection. Modify locates the row by that id.
             If Ins.Execute = True Then
                 Dim Q As New TQuery(_Transaccion.Conexion)
                 Q.Selected(New TField("@@identity"))
@@ -79,7 +79,7 @@ Public Class TAutorizadorServicioBitacora
         Try
             ' Only the authorizer's reply fields, the status and the origin change here. Company,
             ' branch, register, ticket, amount and request date stay as inserted. The row is found
-            ' by _Cols.Bitacora_Id, so that id must be set first, either by Insert or by ListKey.
+            ' by _Cols.Bitacora_Id, so that id must be set first by Insert.
             Dim Upd As New TUpdate(_Transaccion.Conexion)
             Upd.Table = "Autorizador_Servicio_Bitacora"
             Upd.SetValue("Bitacora_CodigoRespuesta", New TValue(_Cols.CodigoRespuesta))
@@ -160,7 +160,8 @@ Public Class TAutorizadorServicioBitacora
             Q.Selected(New TField("A", "Bitacora_Fecha_Respuesta_Autorizador"))
 
             Q.From(New TFrom("Autorizador_Servicio_Bitacora", "A", True))
-            Q.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
+            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Autorizador_Id))
             If Q.Open Then
                 ' An empty result is not an error in the query, but it is reported as a failure.
                 ' It sets _Eof, clears the columns and returns False with "No hay datos".

@@ -117,6 +117,8 @@ Public Class TSucursalMeta : Inherits TManagerTable
             q.Selected(New TField("A", "Periodo"))
             q.Selected(New TField("A", "Meta_Monto"))
             q.Selected(New TField("A", "Meta_Dias_Habiles"))
+            q.Selected(New TField("A", "Porc_Merma"))
+            q.Selected(New TField("A", "Monto_Ticket_Promedio"))
             q.Selected(New TField("A", "Meta_Fecha_Actualizacion"))
             q.From(New TFrom("Sucursal_Meta", "A", True))
             q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
@@ -161,9 +163,7 @@ Public Class TSucursalMeta : Inherits TManagerTable
             q.Selected(New TField("A", "Meta_Dias_Habiles"))
             q.Selected(New TField("A", "Meta_Fecha_Actualizacion"))
             q.From(New TFrom("Sucursal_Meta", "A", True))
-            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            q.Where(New TField("A", "Periodo"), OperadoresFiltros.Igual, New TValue(_Cols.Periodo))
+            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If q.Open() Then
                 ' List returns True even when no row matches. Callers tell an empty result apart
@@ -172,8 +172,7 @@ Public Class TSucursalMeta : Inherits TManagerTable
                 Me.Clear()
                 _Data.Tables.Add(q.Data)
                 _MsgError = ""
-                ' _Cols is cleared after loading, so Col no longer holds the filter values that
-                ' were used.
+                ' _Cols is cleared after loading; the filter comes from Param, not from Col.
                 _Cols.Initialize()
                 Return True
             Else
@@ -309,8 +308,7 @@ Public Class TSucursalMeta : Inherits TManagerTable
     End Function
 
     Protected Overrides Sub Record_Load()
-        ' This reads only the first row and only the columns ListKey and List select. Porc_Merma
-        ' and Monto_Ticket_Promedio are not refreshed from the row.
+        ' This reads only the first row, with the columns ListKey selects.
         _Cols.Initialize()
         With _Data.Tables(0).Rows(0)
             _Cols.Emp_Id = .Item("Emp_Id")
@@ -318,6 +316,8 @@ Public Class TSucursalMeta : Inherits TManagerTable
             _Cols.Periodo = .Item("Periodo")
             _Cols.Monto = .Item("Meta_Monto")
             _Cols.Dias_Habiles = .Item("Meta_Dias_Habiles")
+            _Cols.Porc_Merma = .Item("Porc_Merma")
+            _Cols.Monto_Ticket_Promedio = .Item("Monto_Ticket_Promedio")
             _Cols.Fecha_Actualizacion = .Item("Meta_Fecha_Actualizacion")
         End With
     End Sub

@@ -115,7 +115,7 @@ Public Class TFacturacion
                 ' There are three outcomes. Success returns the filled line. A failure with a
                 ' message returns a fresh record carrying only Msg_Error. A failure with an empty
                 ' MSG_Error returns Nothing, so callers must handle all three.
-                If mFact.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, pForma_Pago_Descuento, pForma_Pago_Tarjeta_Id, pTarjeta_Id, pMonederoTarj_Id, pFactura_Clase, pFactura_Clase_Llave, pFactura_Tipo) Then
+                If mFact.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, pForma_Pago_Descuento, pForma_Pago_Tarjeta_Id, 0, pTarjeta_Id, pMonederoTarj_Id, pFactura_Clase, pFactura_Clase_Llave) Then
                     mReg = mFact.Col
                 Else
                     If mFact.MSG_Error <> "" Then

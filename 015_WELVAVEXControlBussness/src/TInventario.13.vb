@@ -565,7 +565,7 @@ Partial Public Class TInventario
         Try
             If ValidarConexion(pConexion) Then
                 Dim Obj As New Facturacion.TFacturaLinea(_Transaccion.Conexion)
-                If Obj.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, -1, -1, 0, "0", 0, 0, 0) Then
+                If Obj.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, -1, -1, 0, 0, "0", 0, 0) Then
                     objRes = Obj.Col
                 End If
             End If

@@ -37,7 +37,7 @@ Public Class TPreventas
                 ' same options. Only company, branch, warehouse, article, customer and
                 ' quantity vary. A False result, an invalid connection and an exception all
                 ' give Nothing, so callers cannot tell them apart.
-                If mTransaccion.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, -1, -1, 0, "0", 0, 0L, 0L) = True Then
+                If mTransaccion.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, -1, -1, 0, 0, "0", 0, 0L) = True Then
                     Result = mTransaccion.Col
                 End If
             End If

@@ -217,7 +217,7 @@ Public Class TReceptor_FE
     End Function
 
     ''' <summary>
-    ''' Loads the first receptor whose NumIdentificacion equals Col.NumIdentificacion into Col and
+    ''' Loads the receptor whose Id equals Col.Id into Col and
     ''' appends the result table to Data.
     ''' </summary>
     Public Function ListKey() As Boolean
@@ -245,8 +245,8 @@ Public Class TReceptor_FE
 
             _Select.From(New TFrom("Receptor", "A", True))
 
-            _Select.Where(New TField("A", "NumIdentificacion"), OperadoresFiltros.Igual,
-                          New TValue(_Cols.NumIdentificacion))
+            _Select.Where(New TField("A", "Id"), OperadoresFiltros.Igual,
+                          New TValue(_Cols.Id))
             If _Select.Open Then
                 If _Select.RowCount > 0 Then
                     ' The result table is appended after any table already in Data, while
