@@ -50,8 +50,6 @@ CREATE TABLE Exp_Cotizacion_Detalle (
     Cotizacion_Id int NOT NULL,
     Detalle_Id int NOT NULL,
     Articulo_Id varchar(50) NULL,
-    Cotizacion_cantidad float NULL,
-    Cotizacion_Precio float NULL,
     PRIMARY KEY (Emp_Id, CC_id, Cotizacion_Id, Detalle_Id)
 )
 GO

@@ -596,6 +596,9 @@ Partial Public Class TInventario
             If Me.ValidarConexion(pConexion) Then
 
                 Dim lOb As New TOrdenLocal(Me._Transaccion.Conexion)
+                lOb.Col.Emp_Id = pParam.Empresa
+                lOb.Col.Suc_Id = pParam.Sucursal
+                lOb.Col.Orden_Id = pParam.Id
 
                 If lOb.List(pParam) Then
                     dts = lOb.Data

@@ -773,7 +773,7 @@ Public Class TCotizacion
                                             Case "[EMPRESA]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _EmpresaNombre)
 
-                                            Case "[NUMERO_Cotizacion]"
+                                            Case "[NUMERO_COTIZACION]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _DocumentoActual)
                                             Case "[TELEFONO]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _SucTelefono)
@@ -1311,8 +1311,8 @@ Public Class TCotizacion
                     _SQL.Into("Cotizacion_Id", New TValue(_Cols.Cotizacion_Id))
                     _SQL.Into("Detalle_Id", New TValue(Linea))
                     _SQL.Into("Articulo_Id", New TValue(LnDetalle("Articulo_Id")))
-                    _SQL.Into("Cotizacion_cantidad", New TValue(LnDetalle("Cotizacion_cantidad")))
-                    _SQL.Into("Cotizacion_Precio", New TValue(LnDetalle("Cotizacion_Precio")))
+                    _SQL.Into("Detalle_Cantidad", New TValue(LnDetalle("Cotizacion_cantidad")))
+                    _SQL.Into("Detalle_Cotizacion_Precio_total", New TValue(LnDetalle("Cotizacion_Precio")))
 
                     If _SQL.Execute() Then
                         ' One TInsert is reused for every row, and clearing it after each execute

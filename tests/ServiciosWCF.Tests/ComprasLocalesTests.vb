@@ -94,6 +94,17 @@ Public Class ComprasLocalesTests
         Assert.Equal(60.0, CDbl(vDatos.Tables(0).Rows(0)("Orden_Costo_Neto")))
     End Sub
 
+    ' Two local orders made by the site are each listed by the filter's company, branch and id (Orden_Local_List).
+    <Fact>
+    Public Sub OrdenLocal_List_LeeCadaOrdenPorElFiltro()
+        Dim vLlave = Token()
+        For Each vOrden In {Orden_Aplicada(vLlave, Articulo()), Orden_Aplicada(vLlave, Articulo())}
+            Dim vId = CLng(vOrden.Tables("Encabezado").Rows(0)("Orden_Id"))
+            Dim vDatos = New WCFInventario().Orden_Local_List(vLlave, New WELVAVEX.AccesoTablas.ParamFilter With {.Empresa = Emp, .Sucursal = 1, .Id = vId})
+            Assert.Equal(vId, CLng(Assert.Single(vDatos.Tables(0).Rows.Cast(Of DataRow))("Orden_Id")))
+        Next
+    End Sub
+
     ' An applied CEDI order made by the site is turned into a dispatch by its picking list.
     <Fact>
     Public Sub Pedido_Aplicado_PickingListHaceElDespacho()

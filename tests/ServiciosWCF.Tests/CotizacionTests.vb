@@ -95,6 +95,7 @@ Public Class CotizacionTests
         Dim datos = New WCFExpress().Cotizacion_ListKey(llave, empId, 1, 0, cotizacionId)
         Dim linea = Assert.Single(datos.Tables("Detalle").Rows.Cast(Of DataRow))
         Assert.Equal({"CAFE-19070", "Cafe 19070"}, {CStr(linea("Articulo_Id")), CStr(linea("Articulo_Nombre"))})
+        Assert.Equal({3.0, 100.0}, {CDbl(linea("Detalle_Cantidad")), CDbl(linea("Detalle_Cotizacion_Precio_total"))})
         ' The caller adds the totals it shows to the header it sends.
         datos.Tables("Encabezado").Columns.Add("Cotizacion_Impuesto", GetType(Double), "39")
         datos.Tables("Encabezado").Columns.Add("Cotizacion_Costo_Neto", GetType(Double), "339")
@@ -111,17 +112,37 @@ Public Class CotizacionTests
         Dim valores = antes.Data.Rows.Cast(Of DataRow).ToDictionary(Function(r) CStr(r("Parametro_Nombre")), Function(r) r("Parametro_Valor"))
         Try
             Correo(t, "127.0.0.1", servidor.Port.ToString)
+            Plantilla(t, {"<p>Cotizacion [NUMERO_Cotizacion]</p>", "<p>[CODIGO] [CANTIDAD]</p>"})
             Dim param As New ParamFilter With {.Empresa = empId, .Sucursal = CInt(sucursal.Substring(3)), .Proveedor = CInt(proveedor.Substring(3)),
                                                .Agencia = CInt(agenciaId.Substring(3)), .Id = cotizacionId}
             Assert.Equal("", New WCFExpress().Cotizacion_EnviarCotizacion(llave, param, datos))
             Dim mensaje = File.ReadAllText(Assert.Single(Directory.GetFiles(carpeta, "*.eml")))
             Assert.Contains("tienda19070@example.com", mensaje)
             Assert.Contains("agencia19070@example.com", mensaje)
+            Assert.Contains("<p>Cotizacion " & cotizacionId & "</p>", mensaje)
+            Assert.Contains("<p>CAFE-19070 3.00</p>", mensaje)
         Finally
             servidor.Stop()
+            Plantilla(t, {})
             Correo(t, If(valores.ContainsKey("MailServerAddress"), valores("MailServerAddress"), Nothing), If(valores.ContainsKey("MailPort"), valores("MailPort"), Nothing))
             t.Conexion.Close()
         End Try
+    End Sub
+
+    ''' <summary>The quotation mail's template (EsquemaEmail of type 8, which no operation of the site writes): section n+1 is html(n).</summary>
+    Private Shared Sub Plantilla(t As TTransaction, html As String())
+        Dim borrar As New TDelete(t.Conexion)
+        borrar.Table = "EsquemaEmail"
+        borrar.Where(New TField("Email_Tipo"), OperadoresFiltros.Igual, New TValue(8))
+        Assert.True(borrar.Execute(), borrar.MSG_Error)
+        For i = 0 To html.Length - 1
+            Dim poner As New TInsert(t.Conexion)
+            poner.Table = "EsquemaEmail"
+            For Each par In {("Email_Tipo", CObj(8)), ("Email_Seccion", i + 1), ("Email_Posicion", 1), ("Email_Html", html(i)), ("Email_Etiquetas", "[NUMERO_Cotizacion]")}
+                poner.Into(par.Item1, New TValue(par.Item2))
+            Next
+            Assert.True(poner.Execute(), poner.MSG_Error)
+        Next
     End Sub
 
     ''' <summary>The shared mail settings of Parametro_Generales (Nothing: none).</summary>
