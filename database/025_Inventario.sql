@@ -1316,7 +1316,8 @@ CREATE TABLE INV_Cola_Existencias_lote (
 )
 GO
 -- INV_Cola_Existencias: the stock queue. Every stock change of a document is queued here (025 TColaInventario.Insert
--- from movements, adjustments, pending invoices and counts; 020's invoices, returns and gifts), with Tipo_Operacion
+-- from movements, adjustments, pending invoices and counts; 020's invoices, returns and gifts; 012's dispatches (DES),
+-- guide returns (GUI) and distributions (DIS) of the CEDI), with Tipo_Operacion
 -- (TTipo_Operacion) telling what it changes: 0 the stock, 1 the stock in consignment, 2 the stock and the branch's
 -- average cost, 3 the cost alone, 4 a receipt: the stock and the average cost. Receipts of purchases are not queued:
 -- their *_Aplicar procedures apply them and write their movement rows to INV_Cola_Existencias_Histo themselves.

@@ -970,8 +970,8 @@ END
 GO
 -- Stock card: the applied (AP) or received (RE) inventory movements, in or out as their type adds or takes
 -- stock, the entry of a received transfer at its destination, the applied receipts of purchases and returns to
--- suppliers (the movement rows their procedures write), and the sold lines of each article and warehouse in the
--- range, in date order.
+-- suppliers (the movement rows their procedures write), the CEDI's dispatches, guide returns and distributions (the
+-- movement rows of what they queue), and the sold lines of each article and warehouse in the range, in date order.
 CREATE PROCEDURE dbo.Rep_Inv_Kardex @Emp_Id int, @Sucursales varchar(max), @Bodegas varchar(max), @Articulos varchar(max), @Fecha_Inicio datetime, @Fecha_Fin datetime AS
 BEGIN
     SET NOCOUNT ON;
@@ -994,9 +994,10 @@ BEGIN
           WHERE H.Mov_Estado = 'RE' AND H.Bodega_Destino IS NOT NULL
           UNION ALL
           SELECT C.Emp_Id, C.Suc_Id, C.Bodega_Id, C.Articulo_Id, C.Cola_Fecha, C.Documento_Tipo, C.Documento_Id,
-                 CASE WHEN C.Documento_Tipo = 'DEV' THEN 'DEVOLUCION' ELSE 'COMPRA' END, CASE WHEN C.Cola_Cantidad > 0 THEN C.Cola_Cantidad ELSE 0 END,
+                 CASE C.Documento_Tipo WHEN 'DEV' THEN 'DEVOLUCION' WHEN 'DES' THEN 'DESPACHO' WHEN 'GUI' THEN 'DEVOLUCION GUIA'
+                     WHEN 'DIS' THEN 'DISTRIBUCION' ELSE 'COMPRA' END, CASE WHEN C.Cola_Cantidad > 0 THEN C.Cola_Cantidad ELSE 0 END,
                  CASE WHEN C.Cola_Cantidad < 0 THEN -C.Cola_Cantidad ELSE 0 END, C.Cola_Costo_Neto
-          FROM INV_Cola_Existencias_Histo C WHERE C.Documento_Tipo IN ('LOC', 'EXT', 'CED', 'DEV')
+          FROM INV_Cola_Existencias_Histo C WHERE C.Documento_Tipo IN ('LOC', 'EXT', 'CED', 'DEV', 'DES', 'GUI', 'DIS')
           UNION ALL
           SELECT V.Emp_Id, V.Suc_Id, V.Bodega_Id, V.Articulo_Id, E.Factura_Fecha, 'FAC', E.Factura_Id, 'VENTA', 0, V.Detalle_Cantidad, V.Detalle_Costo_Unitario
           FROM (SELECT Emp_Id, Suc_Id, Caja_Id, TipoDoc_Id, Factura_Id, Bodega_Id, Articulo_Id, Detalle_Cantidad, Detalle_Costo_Unitario FROM Factura_Detalle
