@@ -585,7 +585,7 @@ Partial Public Class TInventario
 
                 ' Unlike the overload above, this passes pMostrarArtsConError and the
                 ' payment-method values through to the scan.
-                If Obj.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, pMostrarArtsConError, pForma_Pago_Descuento, pForma_Pago_Tarjeta_Id) Then
+                If Obj.ListScaneo(pEmp_id, pSuc_id, pBod_id, pArt_id, pCliente_id, pCantidad, pMostrarArtsConError, pForma_Pago_Descuento, pForma_Pago_Tarjeta_Id, 0) Then
 
                     objRes = Obj.Col
                     ' The data-layer message is copied onto the line even when the scan succeeds,

@@ -35,6 +35,11 @@ Public Class LecturasPorLlaveTests
 
         Dim linea = New WCFFacturacion().Determinar_Articulo(llave, Emp, 1, 1, articulo.Articulo_Id, 0, 1, 0, 0, 0, "MONEDERO", 1, 0, 1)
         Assert.Equal(900.0, CDbl(linea.Precio(0)))
+        ' Asked to show articles with errors, the proforma scan fills the line of an article that is
+        ' not in the warehouse and carries the message.
+        Dim proforma = New WCFInventarioAux().PrefacProforma_Determinar_Articulo_(llave, Emp, 1, 2, articulo.Articulo_Id, 0, 1, True, 0, 0)
+        Assert.Equal("Cafe 5050", proforma.Nombre)
+        Assert.Contains("bodega", proforma.Msg_Error)
     End Sub
 
     ' E-invoicing receptors: each receptor made is read back by the id its insert answers.
