@@ -160,9 +160,9 @@ CREATE TABLE Caja (
     Caja_Muestra_Error bit NULL,
     Caja_Utilizada bit NULL,
     Caja_Host varchar(100) NULL,
-    Caja_Apartado_Pago bit NULL,
+    Caja_Apartado_Pago varchar(255) NULL,
     Caja_Facturacion_Negativa bit NULL,
-    Caja_Facturacion_Pago bit NULL,
+    Caja_Facturacion_Pago varchar(255) NULL,
     Caja_Cantidad_Maxima_Linea decimal(18,4) NULL,
     Caja_Monto_Maximo_Linea decimal(18,4) NULL,
     Caja_Monto_Maximo_Facturado decimal(18,4) NULL,
@@ -187,10 +187,10 @@ CREATE TABLE SubDocumento (
     Emp_Id int NOT NULL,
     SubDoc_Id int NOT NULL,
     SubDoc_Nombre varchar(100) NULL,
-    Doc_Id int NULL,
+    Doc_Id int NOT NULL,
     SubDoc_Tipo_Consecutivo varchar(10) NULL,
     SubDoc_EsFacturaElectronica bit NULL,
-    Consecutivo int NULL,
+    Consecutivo bigint IDENTITY(1,1) NOT NULL,
     SubDoc_Comportamiento varchar(255) NULL,
     SubDoc_Control_Resolucion bit NULL,
     SubDoc_DevuelveFP varchar(255) NULL,
@@ -199,7 +199,7 @@ CREATE TABLE SubDocumento (
     SubDoc_Id_Referencia bigint NULL,
     SubDoc_Solicita_Identificacion_Monto float NULL,
     SubDoc_Solicita_Identificacion_PV varchar(255) NULL,
-    PRIMARY KEY (Emp_Id, SubDoc_Id)
+    PRIMARY KEY (Emp_Id, Doc_Id, SubDoc_Id)
 )
 GO
 CREATE TABLE Articulo_Sugerido (

@@ -85,8 +85,9 @@ BEGIN
     INSERT INTO PL_SalarioHisto (empresa, empleado, TipoPlanilla, NumNomina, IngresoDeduccion, Tipo, Prioridad, Cantidad, Monto, Hasta)
     SELECT Empresa, Empleado, TipoPlanilla, @NumNomina, IngresoDeduccion, Tipo, Prioridad, Cantidad, Monto, @FechaHasta
     FROM PL_SalarioActual WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla;
-    INSERT INTO Pl_LibroSalarios (Empresa, Empleado, Ano, Mes, Ingresos, Ingresos_Moneda_Extranjera, Deducciones, Renta, DiasLaborados, CreditoFiscal, DeduccionExcluyente)
-    SELECT DISTINCT S.Empresa, S.Empleado, @Ano, @Mes, 0, 0, 0, 0, 0, 0, 0
+    INSERT INTO Pl_LibroSalarios (Empresa, Empleado, Ano, Mes, Ingresos, Ingresos_Moneda_Extranjera, Deducciones, Renta, DiasLaborados, CreditoFiscal, DeduccionExcluyente,
+        Area, Depto, Seccion, Oficina, DiasIns, Subsidios, Extraordinario, MontoSeguroObligatorio, Usuario_Fecha_Actualiza)
+    SELECT DISTINCT S.Empresa, S.Empleado, @Ano, @Mes, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, GETDATE()
     FROM PL_SalarioActual S
     WHERE S.Empresa = @Empresa AND S.TipoPlanilla = @TipoPlanilla
       AND NOT EXISTS (SELECT 1 FROM Pl_LibroSalarios L WHERE L.Empresa = S.Empresa AND L.Empleado = S.Empleado AND L.Ano = @Ano AND L.Mes = @Mes);

@@ -347,8 +347,8 @@ CREATE TABLE Inv_Bitacora_Ent_Cambio_Precio (
     Bit_Margen4 float NULL,
     Bit_Margen5 float NULL,
     Bit_Margen6 float NULL,
-    Bit_Precio_x_Empresa float NULL,
-    Bit_Costo_x_Empresa float NULL,
+    Bit_Precio_x_Empresa varchar(2) NULL,
+    Bit_Costo_x_Empresa varchar(2) NULL,
     Bit_Ultimo_Costo float NULL,
     Bitacora_id bigint NULL
 )
