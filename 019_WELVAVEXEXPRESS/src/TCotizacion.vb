@@ -780,7 +780,7 @@ Public Class TCotizacion
                                             Case "[PROVEEDOR]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _ProveedorActual)
 
-                                            Case "[LBL_Cotizacion]"
+                                            Case "[LBL_COTIZACION]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, "Número de Cotizacion Local")
                                             Case "[LBL_PO]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, "P.O.")
@@ -811,7 +811,7 @@ Public Class TCotizacion
                                                 emailWork = emailWork.Replace(LnEtiquetas, "Código")
                                             Case "[LBL_NOMBRE]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, "Nombre")
-                                            Case "[Cotizacion_UsuarioES]"
+                                            Case "[COTIZACION_USUARIOES]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _Cotizacion_Usuario)
                                             Case "[CONTACTO]"
                                                 emailWork = emailWork.Replace(LnEtiquetas, _Contacto)

@@ -112,14 +112,14 @@ Public Class CotizacionTests
         Dim valores = antes.Data.Rows.Cast(Of DataRow).ToDictionary(Function(r) CStr(r("Parametro_Nombre")), Function(r) r("Parametro_Valor"))
         Try
             Correo(t, "127.0.0.1", servidor.Port.ToString)
-            Plantilla(t, {"<p>Cotizacion [NUMERO_Cotizacion]</p>", "<p>[CODIGO] [CANTIDAD]</p>"})
+            Plantilla(t, {"<p>Cotizacion [NUMERO_Cotizacion] de [Cotizacion_UsuarioES]</p>", "<p>[CODIGO] [CANTIDAD]</p>"})
             Dim param As New ParamFilter With {.Empresa = empId, .Sucursal = CInt(sucursal.Substring(3)), .Proveedor = CInt(proveedor.Substring(3)),
                                                .Agencia = CInt(agenciaId.Substring(3)), .Id = cotizacionId}
             Assert.Equal("", New WCFExpress().Cotizacion_EnviarCotizacion(llave, param, datos))
             Dim mensaje = File.ReadAllText(Assert.Single(Directory.GetFiles(carpeta, "*.eml")))
             Assert.Contains("tienda19070@example.com", mensaje)
             Assert.Contains("agencia19070@example.com", mensaje)
-            Assert.Contains("<p>Cotizacion " & cotizacionId & "</p>", mensaje)
+            Assert.Contains("<p>Cotizacion " & cotizacionId & " de admin</p>", mensaje)
             Assert.Contains("<p>CAFE-19070 3.00</p>", mensaje)
         Finally
             servidor.Stop()
@@ -138,7 +138,7 @@ Public Class CotizacionTests
         For i = 0 To html.Length - 1
             Dim poner As New TInsert(t.Conexion)
             poner.Table = "EsquemaEmail"
-            For Each par In {("Email_Tipo", CObj(8)), ("Email_Seccion", i + 1), ("Email_Posicion", 1), ("Email_Html", html(i)), ("Email_Etiquetas", "[NUMERO_Cotizacion]")}
+            For Each par In {("Email_Tipo", CObj(8)), ("Email_Seccion", i + 1), ("Email_Posicion", 1), ("Email_Html", html(i)), ("Email_Etiquetas", "[NUMERO_Cotizacion]|[Cotizacion_UsuarioES]")}
                 poner.Into(par.Item1, New TValue(par.Item2))
             Next
             Assert.True(poner.Execute(), poner.MSG_Error)
