@@ -38,7 +38,7 @@ Public Class DevolucionTests
         Assert.True(vRespuesta = "", vRespuesta)
 
         ' The point of sale sends the sale's header and lines back under the return's number, with the
-        ' invoice it returns.
+        ' invoice it returns and the return's series and resolution as text.
         Dim vDatos = FacturaInsertTests.Venta(Emp, 81L, 4)
         With vDatos.Tables("Encabezado")
             .Columns.Add("AcumMonedero", GetType(Double))
@@ -52,10 +52,10 @@ Public Class DevolucionTests
         Next
         vDatos.Tables.Add(New DataTable("Impuestos"))
         vDatos.Tables.Add(New DataTable("Descuento"))
-        vDatos.Tables.Add(FacturaInsertTests.Tabla("Devolucion", "Devolucion_Numero Serie_id Resolucion_id SubDoc_id_Factura Factura_Numero Serie_id_Factura " &
+        vDatos.Tables.Add(FacturaInsertTests.Tabla("Devolucion", "Devolucion_Numero SubDoc_id_Factura Factura_Numero Serie_id_Factura " &
             "Resolucion_id_Factura Saldo Gastado Operacion_Id Devolucion_Efectivo Factura_Identificador_FE", "Factura_Folio_Electronico Factura_SubDoc_Tipo_Consecutivo",
             "Emp_Id", Emp, "Suc_Id", 1, "Caja_Id", 2, "SubDoc_id", 1, "TipoDoc_Factura", 1, "Suc_Factura", 1, "Caja_Factura", 2, "Factura_Id", 80L,
-            "Cliente_Id", 9L, "Total", 113.0, "Cierre_Id", 4))
+            "Cliente_Id", 9L, "Total", 113.0, "Cierre_Id", 4, "Serie_id", "A", "Resolucion_id", "A"))
         vRespuesta = vServicio.Devolucion_Insert(Token(), vDatos)
         Assert.True(vRespuesta = "", vRespuesta)
 
