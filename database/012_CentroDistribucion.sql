@@ -573,10 +573,11 @@ BEGIN
                                          THEN Detalle_Cantidad_Pedida ELSE Detalle_Cantidad_Auditada END,
         Detalle_Estado = 'AP'
     WHERE Emp_Id = @Emp_Id AND CEDI_Id = @CEDI_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND SubPedido_Id = @SubPedido_Id
-    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id)
+    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Costo_Neto)
     SELECT Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, GETDATE(), 0, -(SELECT SUM(D.Detalle_Cantidad_Auditada) FROM Inv_Despacho_Detalle D
             WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
-              AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id), 'DES', @Pedido_Id
+              AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id), 'DES', @Pedido_Id,
+            (SELECT S.AxS_Costo_Actual FROM Articulo_x_Sucursal S WHERE S.Emp_Id = Articulo_x_Bodega.Emp_Id AND S.Suc_Id = Articulo_x_Bodega.Suc_Id AND S.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
     FROM Articulo_x_Bodega
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @CEDI_Id AND Bodega_Id = @Bodega
       AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Despacho_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id
@@ -718,10 +719,11 @@ BEGIN
     SET NOCOUNT ON;
     IF NOT EXISTS (SELECT 1 FROM Inv_Guia_Encabezado WHERE Emp_Id = @Emp_Id AND Guia_Id = @Guia_Id AND Guia_Estado = 'AP')
         RETURN;
-    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id)
+    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Costo_Neto)
     SELECT Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, GETDATE(), 0, (SELECT SUM(V.Cantidad_Devuelta) FROM Inv_Guia_Devolucion V
             WHERE V.Emp_Id = @Emp_Id AND V.Guia_Id = @Guia_Id AND V.CEDI_id = Articulo_x_Bodega.Suc_Id
-              AND V.Articulo_id = Articulo_x_Bodega.Articulo_Id), 'GUI', @Guia_Id
+              AND V.Articulo_id = Articulo_x_Bodega.Articulo_Id), 'GUI', @Guia_Id,
+            (SELECT S.AxS_Costo_Actual FROM Articulo_x_Sucursal S WHERE S.Emp_Id = Articulo_x_Bodega.Emp_Id AND S.Suc_Id = Articulo_x_Bodega.Suc_Id AND S.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
     FROM Articulo_x_Bodega
     WHERE Emp_Id = @Emp_Id AND Bodega_Id = @Bodega_Id
       AND EXISTS (SELECT 1 FROM Inv_Guia_Devolucion V WHERE V.Emp_Id = @Emp_Id AND V.Guia_Id = @Guia_Id
@@ -780,10 +782,11 @@ BEGIN
     SELECT @Bodega = B.Bodega_Id FROM Inv_Dist_Encabezado A
     JOIN Boleta_Local_Encabezado B ON B.Emp_Id = A.Emp_Id AND B.Suc_Id = A.Suc_Id AND B.Boleta_Id = A.Boleta_Id
     WHERE A.Emp_Id = @Emp_Id AND A.Suc_Id = @Suc_Id AND A.Dist_Id = @Dist_Id
-    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id)
+    INSERT INTO INV_Cola_Existencias (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Tipo_Operacion, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Costo_Neto)
     SELECT Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, GETDATE(), 0, -(SELECT SUM(P.Detalle_Cantidad) FROM Inv_Dist_Detalle_Ped P
             WHERE P.Emp_id = @Emp_Id AND P.Suc_id = @Suc_Id AND P.Dist_id = @Dist_Id AND P.Tipo = 0
-              AND P.Articulo_Id = Articulo_x_Bodega.Articulo_Id), 'DIS', @Dist_Id
+              AND P.Articulo_Id = Articulo_x_Bodega.Articulo_Id), 'DIS', @Dist_Id,
+            (SELECT S.AxS_Costo_Actual FROM Articulo_x_Sucursal S WHERE S.Emp_Id = Articulo_x_Bodega.Emp_Id AND S.Suc_Id = Articulo_x_Bodega.Suc_Id AND S.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
     FROM Articulo_x_Bodega
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id
       AND Bodega_Id = ISNULL(@Bodega, (SELECT MIN(X.Bodega_Id) FROM Articulo_x_Bodega X WHERE X.Emp_Id = Articulo_x_Bodega.Emp_Id

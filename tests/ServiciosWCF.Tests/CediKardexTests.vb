@@ -5,7 +5,7 @@ Imports ServiciosWCF
 ''' <summary>
 ''' The CEDI's stock card (WCFReportes, Inv_Kardex) after its own movements made through WCFInventario and
 ''' WCFInventarioAux: a dispatch applied, a guide liquidated with a returned quantity and a distribution applied.
-''' Company 1 (its parameters are the seed's), branch 1 as CEDI with warehouse 2, an article of its own.
+''' Company 1 (its parameters are the seed's), branch 1 as CEDI with warehouse 2, an article of its own at a cost of 4 there.
 ''' </summary>
 Public Class CediKardexTests
     Implements IClassFixture(Of RegistroInventario)
@@ -19,8 +19,8 @@ Public Class CediKardexTests
         Return vTabla
     End Function
 
-    ' The CEDI's kardex lists the dispatch (3 out), the guide's return (1 in) and the distribution (2 out), and
-    ' nets to the warehouse's stock.
+    ' The CEDI's kardex lists the dispatch (3 out), the guide's return (1 in) and the distribution (2 out), each at
+    ' the article's cost, and nets to the warehouse's stock.
     <Fact>
     Public Sub Kardex_ListaDespachoDevolucionDeGuiaYDistribucion_YCuadraConLaExistencia()
         Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
@@ -34,6 +34,7 @@ Public Class CediKardexTests
         Dim vArt = vArticulo.Articulo_Id
         Assert.Equal("ID:" & vArt, New WCFCatalogo().Articulo_Insert(vLlave, vArticulo))
         Assert.Equal("", New WCFCatalogoAux().AXB_Insert(vLlave, New TRegArticuloXBodega With {.Emp_Id = 1, .Suc_Id = 1, .Bodega_Id = 2, .Articulo_Id = vArt, .Activo = True}))
+        Assert.Equal("", New WCFCatalogoAux().AXS_Insert(vLlave, New TRegArticuloXSucursal With {.Emp_Id = 1, .Suc_Id = 1, .Articulo_Id = vArt, .Costo_Actual = 4, .Activo = True}))
 
         ' The branch's order to the CEDI, its picking list (the dispatch) and the dispatch applied.
         Dim vPedido As New DataSet
@@ -93,7 +94,7 @@ Public Class CediKardexTests
 
         Dim vKardex = New WCFReportes().Generar_Reporte(vLlave, New TParamRep With {.Tipo = TTipoReporte.Inv_Kardex, .Empresa = 1, .Sucursales = "1",
             .Bodegas = "2", .Articulos = vArt, .Fecha_Inicio = Today, .Fecha_Fin = Today}).Tables("Kardex").Rows.Cast(Of DataRow).ToList()
-        Assert.Equal({"DES:0:3", "DIS:0:2", "GUI:1:0"}, vKardex.Select(Function(f) f("Documento") & ":" & CDbl(f("Entrada")) & ":" & CDbl(f("Salida"))).OrderBy(Function(s) s))
+        Assert.Equal({"DES:0:3:4", "DIS:0:2:4", "GUI:1:0:4"}, vKardex.Select(Function(f) f("Documento") & ":" & CDbl(f("Entrada")) & ":" & CDbl(f("Salida")) & ":" & CDbl(f("Costo_Unitario"))).OrderBy(Function(s) s))
         Dim vExistencia = New WCFCatalogoAux().AXB_ListKey(vLlave, 1, 1, 2, vArt).Existencia
         Assert.Equal(-4.0, vExistencia)
         Assert.Equal(vExistencia, vKardex.Sum(Function(f) CDbl(f("Entrada")) - CDbl(f("Salida"))))
