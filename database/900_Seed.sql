@@ -50,7 +50,8 @@ INSERT INTO Exp_Estatus (Emp_Id, Estatus_Id, Estatus_Nombre) VALUES
 (1, 'O', 'Orden'), (1, 'P', 'Pospuesta'), (1, 'R', 'Ruta'), (1, 'T', 'Entregado'), (1, 'V', 'Venta')
 GO
 -- The invoice sub-document of company 1's tills when the branch does not issue e-invoices (type NA, below).
-INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica) VALUES (1, 1, 'Factura', 1, 'NA', 0)
+INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica, SubDoc_Comportamiento, SubDoc_Id_Referencia,
+    SubDoc_Control_Resolucion, SubDoc_EsAnulacion, SubDoc_DevuelveFP, SubDoc_Solicita_Identificacion_PV, SubDoc_Solicita_Identificacion_Monto) VALUES (1, 1, 'Factura', 1, 'NA', 0, '0', 0, 0, 0, '0', '0', 0)
 GO
 INSERT INTO Seg_Rol (Rol_Id, Rol_Nombre, Rol_Padre, Rol_Nivel, Rol_Porc_Cambio_Precio, Rol_Ver_Todas_Sucursal_Rep, Usuario_Id_Crea, Usuario_Id_Actualiza, Rol_Fec_Creacion, Rol_Fec_Actualizacion)
 VALUES (1, 'Administrador', 0, 0, 0, 1, 1, 1, '2024-01-01', '2024-01-01')

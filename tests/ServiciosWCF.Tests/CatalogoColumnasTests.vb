@@ -4,7 +4,7 @@ Imports ServiciosWCF
 
 ''' <summary>
 ''' Catalog jobs whose values must fit their columns, through the services as the site creates them: company 7015 of the
-''' seed (its tills read its Formato_Pais), and a company of its own per run for the sub-documents.
+''' seed (its tills read its Formato_Pais), and a company of its own per run for the sub-documents (besides company 1's seeded one).
 ''' </summary>
 Public Class CatalogoColumnasTests
     Implements IClassFixture(Of RegistroSistemas)
@@ -61,5 +61,12 @@ Public Class CatalogoColumnasTests
         Assert.Equal("ID:1 ID:1", factura & " " & devolucion)
         Assert.Equal("Devolucion", New WCFCatalogoAux2().SubDocumento_ListKey(llave, empresa, TipoDocumento.Devolucion, 1).Nombre)
         Assert.Equal("Factura", New WCFCatalogoAux2().SubDocumento_ListKey(llave, empresa, TipoDocumento.Facturacion_Contado, 1).Nombre)
+    End Sub
+
+    ' The seeded invoice sub-document of company 1 reads back with its behaviour, as a site-made one does.
+    <Fact>
+    Public Sub SubDocumento_FacturaDeLaSemillaSeLee()
+        Dim leido = New WCFCatalogoAux2().SubDocumento_ListKey(Token(), 1, TipoDocumento.Facturacion_Contado, 1)
+        Assert.Equal("Factura Ninguno", leido.Nombre & " " & leido.Comportamiento.ToString())
     End Sub
 End Class
