@@ -819,7 +819,7 @@ namespace WELVAVEX.ControlBusiness
                 if (ValidarConexion(pConexion))
                 {
                     _RangosRenta = new WELVAVEX.Planillas.TRangosRenta(_Transaccion.Conexion);
-                    _RangosRenta.Cols.Consecutivo = _RangosRenta.Listar(null) ? (_RangosRenta.ColsList.Find(r => r.Desde == pDesde) ?? new TRegRangosRenta()).Consecutivo : 0;
+                    if (_RangosRenta.Listar(null)) _RangosRenta.Cols.Consecutivo = (_RangosRenta.ColsList.Find(r => r.Desde == pDesde) ?? new TRegRangosRenta()).Consecutivo;
                     if (_RangosRenta.ListKey())
                     {
                         mResult = _RangosRenta.Cols;
