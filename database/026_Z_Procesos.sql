@@ -69,9 +69,10 @@ BEGIN
 END
 GO
 -- PL_GenCierrePlanilla: closes the run: the period goes to pl_TipoPlanillaHisto, the lines to
--- PL_SalarioHisto (with the period's end), each employee's incomes, deductions and income tax to the
--- month of the salary book; the temporary incomes and deductions lose one payment of their count
--- (Vigencia), and the open lines are cleared for the next run.
+-- PL_SalarioHisto (with the period's end), each employee's incomes, overtime (the HorasExtra* /
+-- HorasDobles* concepts of the parameters), subsidies (PagoIncapacidad, Maternidad), deductions, income
+-- tax and unit (PL_Empleados_Ubicacion) to the month of the salary book; the temporary incomes and
+-- deductions lose one payment of their count (Vigencia), and the open lines are cleared for the next run.
 CREATE PROCEDURE dbo.PL_GenCierrePlanilla @Empresa int, @TipoPlanilla int, @Periodicidad int, @NumNomina int, @DiasPeriodo decimal(18,2), @HrsPeriodo decimal(18,2),
     @FechaDesde datetime, @FechaHasta datetime, @UltimaMes bit = 0 AS
 BEGIN
@@ -92,12 +93,21 @@ BEGIN
     WHERE S.Empresa = @Empresa AND S.TipoPlanilla = @TipoPlanilla
       AND NOT EXISTS (SELECT 1 FROM Pl_LibroSalarios L WHERE L.Empresa = S.Empresa AND L.Empleado = S.Empleado AND L.Ano = @Ano AND L.Mes = @Mes);
     UPDATE Pl_LibroSalarios SET
-        Ingresos = ISNULL(Ingresos, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'I'),
+        Ingresos = ISNULL(Ingresos, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'I'
+            AND NOT EXISTS (SELECT 1 FROM PL_ParametrosPlanilla P WHERE P.Empresa = S.Empresa AND S.IngresoDeduccion IN (P.HorasExtraRM, P.HorasDoblesRM, P.HorasExtrasAG, P.HorasExtrasDoblesAG, P.PagoIncapacidad, P.Maternidad))),
+        Extraordinario = ISNULL(Extraordinario, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S INNER JOIN PL_ParametrosPlanilla P ON P.Empresa = S.Empresa WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'I'
+            AND S.IngresoDeduccion IN (P.HorasExtraRM, P.HorasDoblesRM, P.HorasExtrasAG, P.HorasExtrasDoblesAG)),
+        Subsidios = ISNULL(Subsidios, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S INNER JOIN PL_ParametrosPlanilla P ON P.Empresa = S.Empresa WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'I'
+            AND S.IngresoDeduccion IN (P.PagoIncapacidad, P.Maternidad)),
         Deducciones = ISNULL(Deducciones, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'D'),
         Renta = ISNULL(Renta, 0) + (SELECT ISNULL(SUM(S.Monto), 0) FROM PL_SalarioActual S WHERE S.Empresa = Pl_LibroSalarios.Empresa AND S.Empleado = Pl_LibroSalarios.Empleado AND S.TipoPlanilla = @TipoPlanilla AND S.Tipo = 'D' AND S.IngresoDeduccion = @Renta),
         DiasLaborados = ISNULL(DiasLaborados, 0) + @DiasPeriodo
     WHERE Empresa = @Empresa AND Ano = @Ano AND Mes = @Mes
       AND Empleado IN (SELECT Empleado FROM PL_SalarioActual WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla);
+    UPDATE L SET L.Area = U.Area, L.Depto = U.Depto, L.Seccion = U.Seccion, L.Oficina = U.Oficina
+    FROM Pl_LibroSalarios L INNER JOIN PL_Empleados_Ubicacion U ON U.Empresa = L.Empresa AND U.Empleado = L.Empleado
+    WHERE L.Empresa = @Empresa AND L.Ano = @Ano AND L.Mes = @Mes
+      AND L.Empleado IN (SELECT Empleado FROM PL_SalarioActual WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla);
     UPDATE Pl_IngDedTemporales SET Vigencia = Vigencia - 1, Corte_Realizado = 0
     WHERE Empresa = @Empresa AND Vigencia > 0
       AND Empleado IN (SELECT Empleado FROM PL_Empleados WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla);
