@@ -71,7 +71,7 @@ GO
 -- PL_GenCierrePlanilla: closes the run: the period goes to pl_TipoPlanillaHisto, the lines to
 -- PL_SalarioHisto (with the period's end), each employee's incomes, overtime (the HorasExtra* /
 -- HorasDobles* concepts of the parameters), subsidies (PagoIncapacidad, Maternidad), deductions, income
--- tax and unit (PL_Empleados_Ubicacion) to the month of the salary book; the temporary incomes and
+-- tax and the employee's unit (PL_Empleados) to the month of the salary book; the temporary incomes and
 -- deductions lose one payment of their count (Vigencia), and the open lines are cleared for the next run.
 CREATE PROCEDURE dbo.PL_GenCierrePlanilla @Empresa int, @TipoPlanilla int, @Periodicidad int, @NumNomina int, @DiasPeriodo decimal(18,2), @HrsPeriodo decimal(18,2),
     @FechaDesde datetime, @FechaHasta datetime, @UltimaMes bit = 0 AS
@@ -105,7 +105,7 @@ BEGIN
     WHERE Empresa = @Empresa AND Ano = @Ano AND Mes = @Mes
       AND Empleado IN (SELECT Empleado FROM PL_SalarioActual WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla);
     UPDATE L SET L.Area = U.Area, L.Depto = U.Depto, L.Seccion = U.Seccion, L.Oficina = U.Oficina
-    FROM Pl_LibroSalarios L INNER JOIN PL_Empleados_Ubicacion U ON U.Empresa = L.Empresa AND U.Empleado = L.Empleado
+    FROM Pl_LibroSalarios L INNER JOIN PL_Empleados U ON U.Empresa = L.Empresa AND U.Empleado = L.Empleado
     WHERE L.Empresa = @Empresa AND L.Ano = @Ano AND L.Mes = @Mes
       AND L.Empleado IN (SELECT Empleado FROM PL_SalarioActual WHERE Empresa = @Empresa AND TipoPlanilla = @TipoPlanilla);
     UPDATE Pl_IngDedTemporales SET Vigencia = Vigencia - 1, Corte_Realizado = 0

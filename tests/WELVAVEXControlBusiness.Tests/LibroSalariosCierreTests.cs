@@ -49,9 +49,7 @@ namespace WELVAVEX.ControlBusiness.Tests
             for (int i = 0; i < 2; i++)
             {
                 vEmpleados[i] = int.Parse(new TPlanilla().Empleados_Guardar(_Llave, new TRegEmpleado { Empresa = vEmpresa, Nombre = "Ana", Apellido1 = "Mora", Apellido2 = "Solís",
-                    Estado = "A", TipoPlanilla = vTipo, SalarioBase = 600000, Usuario_Modifica = "test" }));
-                Assert.Equal((i + 1).ToString(), new TPlanilla().EmpleadosUbicacion_Guardar(_Llave, new TRegEmpleadosUbicacion { Empresa = vEmpresa, Empleado = vEmpleados[i],
-                    Area = i + 1, Depto = i + 2, Seccion = i + 3, Oficina = i + 4, Usuario_Modifica = "test" }));
+                    Estado = "A", TipoPlanilla = vTipo, SalarioBase = 600000, Area = i + 1, Depto = i + 2, Seccion = i + 3, Oficina = i + 4, Usuario_Modifica = "test" }));
                 Assert.Equal("", new TPlanilla().IngDedTemporales_Guardar(_Llave, new TRegIngDedTemporales { Empresa = vEmpresa, Empleado = vEmpleados[i], IngresoDeduccion = i + 2,
                     Tipo = "I", IndPorcMonto = "M", Monto = 25000 * (i + 1), Vigencia = 1, Usuario_Modifica = "test" }));
             }
