@@ -482,7 +482,12 @@ static class Translator
         {
             if (t[i].IsSym("(")) depth++;
             else if (t[i].IsSym(")")) { depth--; while (depths.Count > 0 && depths.Peek() > depth) depths.Pop(); }
-            else if (t[i].Is("select") && Prev(t, i) is int p && p >= 0 && t[p].IsAny("union", "all")) depths.Push(depth);
+            else if (t[i].Is("select") && Prev(t, i) is int p && p >= 0 && t[p].IsAny("union", "all"))
+            {
+                depths.Push(depth);
+                // DISTINCT after UNION (not ALL) is the union's own; PostgreSQL would type that SELECT's literals as text
+                if (t[p].Is("union") && NextTok(t, i).Is("distinct")) t.RemoveAt(Next(t, i));
+            }
             else if (depths.Count > 0 && depths.Peek() == depth && t[i].IsAny("from", "where", "union", "group", "order", "having")) depths.Pop();
             else if (depths.Count > 0 && depths.Peek() == depth && t[i].Kind == K.Num && (t[Prev(t, i)].IsSym(",") || t[Prev(t, i)].Is("select"))
                      && Next(t, i) is int n && n >= 0 && (t[n].IsSym(",") || t[n].Kind == K.Word || t[n].Kind == K.Quoted))
@@ -564,6 +569,8 @@ static class Translator
             if (baseType is "datetime" or "smalldatetime" or "datetime2" or "date")
                 return $"CAST(to_timestamp({expression}, '{format}') AS {MapType(type, false)})";
         }
+        // a text of a time alone is a time of 1900-01-01 to SQL Server (setup.sql)
+        if (style == null && baseType is "datetime" or "smalldatetime") return $"sql_datetime({expression})";
         return $"CAST({expression} AS {MapType(type, false)})";
     }
 

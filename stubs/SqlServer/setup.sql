@@ -33,6 +33,17 @@ CREATE FUNCTION sql_subtract_days(timestamp, numeric) RETURNS timestamp LANGUAGE
 CREATE OPERATOR + (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = sql_add_days);
 CREATE OPERATOR - (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = sql_subtract_days);
 
+-- CONVERT(date, x, style) is to_timestamp(x, format): SQL Server applies a style to text only, a datetime keeps its value
+CREATE FUNCTION to_timestamp(timestamp, text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1';
+-- CONVERT(datetime, text) is sql_datetime: a time alone (hh:mi:ss[:mmm], style 114) is that time of 1900-01-01;
+-- a datetime compared with a text compares with the text's datetime ('yyyymmdd' is that day)
+CREATE FUNCTION sql_datetime(timestamp) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT $1';
+CREATE FUNCTION sql_datetime(text) RETURNS timestamp LANGUAGE sql IMMUTABLE
+  AS $$SELECT CASE WHEN $1 ~ '^\s*\d+:' THEN ('1900-01-01 ' || regexp_replace($1, '^(\s*\d+:\d+:\d+):', '\1.'))::timestamp ELSE $1::timestamp END$$;
+CREATE FUNCTION sql_timestamp_le_text(timestamp, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <= sql_datetime($2)';
+CREATE FUNCTION sql_timestamp_ge_text(timestamp, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 >= sql_datetime($2)';
+CREATE OPERATOR <= (LEFTARG = timestamp, RIGHTARG = text, FUNCTION = sql_timestamp_le_text);
+CREATE OPERATOR >= (LEFTARG = timestamp, RIGHTARG = text, FUNCTION = sql_timestamp_ge_text);
 CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELECT statement_timestamp()::timestamp(3)';  -- one value per statement, as SQL Server's
 CREATE FUNCTION sql_isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION sql_isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2 <> 0)';
@@ -49,6 +60,7 @@ CREATE FUNCTION round(double precision, integer) RETURNS double precision LANGUA
 CREATE FUNCTION round(numeric, integer, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $3 = 0 THEN round($1, $2) ELSE trunc($1, $2) END';
 CREATE FUNCTION isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE
   AS $$SELECT CASE WHEN $1 ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END$$;
+CREATE FUNCTION isnumeric(double precision) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $1 IS NULL THEN 0 ELSE 1 END';
 CREATE FUNCTION iif(boolean, anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT CASE WHEN $1 THEN $2 ELSE $3 END';
 CREATE FUNCTION year(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(year FROM $1)::integer';
 CREATE FUNCTION month(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(month FROM $1)::integer';
