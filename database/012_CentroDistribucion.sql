@@ -289,7 +289,8 @@ CREATE TABLE PV_Prefactura_Detalle_Bono (
     Emp_id int NULL,
     Suc_id int NULL,
     PreFactura_id bigint NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Detalle_Descuento (
@@ -300,7 +301,8 @@ CREATE TABLE PV_Prefactura_Detalle_Descuento (
     Emp_id int NULL,
     Suc_id int NULL,
     PreFactura_id bigint NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Detalle_Gasto_Articulo (
@@ -313,7 +315,8 @@ CREATE TABLE PV_Prefactura_Detalle_Gasto_Articulo (
     Emp_id int NULL,
     Suc_id int NULL,
     Prefactura_Id bigint NULL,
-    Gasto_Id int NULL
+    Gasto_Id int NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Detalle_Impuestos (
@@ -324,7 +327,8 @@ CREATE TABLE PV_Prefactura_Detalle_Impuestos (
     Suc_id int NULL,
     Prefactura_Id bigint NULL,
     Impuesto_Porc_Original float NULL,
-    Impuesto_Porc_Exoneracion float NULL
+    Impuesto_Porc_Exoneracion float NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Detalle_Promocion (
@@ -335,7 +339,8 @@ CREATE TABLE PV_Prefactura_Detalle_Promocion (
     Emp_id int NULL,
     Suc_id int NULL,
     PreFactura_id bigint NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Detalle_Servicio (
@@ -357,7 +362,8 @@ CREATE TABLE PV_Prefactura_Gasto (
     Emp_id int NULL,
     Suc_id int NULL,
     PreFactura_id bigint NULL,
-    Articulo_id varchar(255) NULL
+    Articulo_id varchar(255) NULL,
+    Detalle_Id int NULL
 )
 GO
 CREATE TABLE PV_Prefactura_Patrocinador (
@@ -416,7 +422,153 @@ CREATE TABLE PV_Proforma_Encabezado (
     Proforma_Fecha_Aplica datetime NULL,
     Proforma_Usuario_Aplica int NULL,
     Prefactura_Id int NULL,
-    Proforma_Credito int NULL
+    Proforma_Credito int NULL,
+    Usuario_Id int NULL,
+    Proforma_Cliente varchar(255) NULL,
+    Proforma_Cliente_Ruta varchar(255) NULL,
+    Proforma_Nota_Encabezado varchar(500) NULL,
+    Proforma_Nota_Pie varchar(500) NULL,
+    Proforma_Exento float NULL,
+    Proforma_Gravado float NULL,
+    Proforma_Costo_Bonificacion float NULL,
+    Proforma_Transporte bit NULL,
+    Proforma_Transporte_Fecha datetime NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Identificacion_Id varchar(50) NULL,
+    Identificacion_Nombre varchar(255) NULL,
+    Identificacion_Direccion varchar(500) NULL,
+    Proforma_TipoDoc int NULL,
+    Proforma_SubTipoDoc int NULL,
+    Proforma_Exonera_Tipo varchar(255) NULL,
+    Proforma_Exonera_NumDoc varchar(255) NULL,
+    Proforma_Exonera_Nombre varchar(255) NULL,
+    Proforma_Exonera_Fecha datetime NULL,
+    Proforma_Exonera_Porcentaje float NULL
+)
+GO
+-- The quote's lines and what hangs from them (012 TPrefacProforma, Tipo Proforma): twins of the
+-- PV_Prefactura_Detalle* tables, keyed by Proforma_Id; services keep the Prefactura_Id column the
+-- code writes and reads for both kinds.
+CREATE TABLE PV_Proforma_Detalle (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(50) NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Costo_Unitario float NULL,
+    Detalle_Precio_Unitario money NULL,
+    Detalle_Descuento_Monto float NULL,
+    Detalle_Descuento_Porc float NULL,
+    Detalle_Gasto_Monto float NULL,
+    Detalle_Impuesto_Monto float NULL,
+    Detalle_Impuesto_Porc float NULL,
+    Detalle_Total float NULL,
+    Detalle_Costo_Unitario_Dolar money NULL,
+    Detalle_Tipo_Cambio money NULL,
+    Detalle_Tipo_Linea varchar(200) NULL,
+    Detalle_Articulo_Principal varchar(50) NULL,
+    Detalle_Porc_Precio_Sug float NULL,
+    Detalle_Factor_Unidades float NULL,
+    Detalle_Precio_Original money NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Bono (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Detalle_Cant_Facturado float NULL,
+    Bonificacion_id int NULL,
+    Articulo_bono varchar(255) NULL,
+    Detalle_Cant_bono float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Descuento (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Descuento_Id int NULL,
+    Descuento_Nombre varchar(255) NULL,
+    Descuento_Monto float NULL,
+    Descuento_Porcentaje float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Gasto_Articulo (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Gasto_Id int NULL,
+    Detalle_Cantidad float NULL,
+    Detalle_Precio_Unitario decimal(18,4) NULL,
+    Detalle_Impuesto_Porc float NULL,
+    Detalle_Impuesto_Monto float NULL,
+    Detalle_Total float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Impuestos (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Promocion (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Promocion_Tipo int NULL,
+    Promocion_Id int NULL,
+    Promocion_Nombre varchar(255) NULL,
+    Promocion_Precio int NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Servicio (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Prefactura_Id bigint NULL,
+    Servicio_Id int NULL,
+    Detalle_Monto float NULL,
+    Detalle_Impuesto float NULL,
+    Detalle_Total float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Detalle_Servicio_Impuesto (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Prefactura_Id bigint NULL,
+    Servicio_Id int NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL
+)
+GO
+CREATE TABLE PV_Proforma_Gasto (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Proforma_Id int NULL,
+    Detalle_Id int NULL,
+    Articulo_Id varchar(255) NULL,
+    Gasto_Id int NULL,
+    Gasto_Valor float NULL,
+    Gasto_Monto float NULL,
+    Gasto_Impuesto float NULL,
+    Gasto_Total float NULL
 )
 GO
 CREATE TABLE Sucursal_x_Cedi (

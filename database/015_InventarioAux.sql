@@ -66,7 +66,32 @@ CREATE TABLE PV_Prefactura_Encabezado (
     Prefactura_En_Uso bit NULL,
     Prefactura_Usuario_Usa int NULL,
     Prefactura_Fecha_Uso datetime NULL,
+    Taller_Id int NULL,
+    Reparacion_Id bigint NULL,
+    Identificacion_Id varchar(50) NULL,
+    Identificacion_Nombre varchar(255) NULL,
+    Identificacion_Direccion varchar(500) NULL,
+    Prefactura_TipoDoc int NULL,
+    Prefactura_SubTipoDoc int NULL,
+    Prefactura_Exonera_Tipo varchar(255) NULL,
+    Prefactura_Exonera_NumDoc varchar(255) NULL,
+    Prefactura_Exonera_Nombre varchar(255) NULL,
+    Prefactura_Exonera_Fecha datetime NULL,
+    Prefactura_Exonera_Porcentaje float NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Prefactura_Id)
+)
+GO
+-- The pre-invoice's service taxes (012 TPrefacProforma Insertar_/Determinar_/Borrar_Servicio_Impuesto).
+CREATE TABLE PV_Prefactura_Detalle_Servicio_Impuesto (
+    Emp_Id int NULL,
+    Suc_Id int NULL,
+    Prefactura_Id bigint NULL,
+    Servicio_Id int NULL,
+    Impuesto_Id int NULL,
+    Impuesto_Porc float NULL,
+    Impuesto_Monto float NULL,
+    Impuesto_Porc_Original float NULL,
+    Impuesto_Porc_Exoneracion float NULL
 )
 GO
 

@@ -2352,7 +2352,9 @@ CREATE TABLE PV_Prefactura_Detalle (
     Detalle_id int NULL,
     Detalle_Cotizacion_Telefono_Porc float NULL,
     Detalle_Cotizacion_Telefono_Monto float NULL,
-    CC_id int NULL
+    CC_id int NULL,
+    Detalle_Articulo_Principal varchar(50) NULL,
+    Detalle_Cantidad_Comprometida float NULL
 )
 GO
 -- Ticket_Detalle_Lote: first read at TFacturaInv.6.vb.
