@@ -304,7 +304,7 @@ Partial Public Class TPrefacProforma
                             Me._DtDetalle.Rows.Add(DRDetalleC)
                         Next
 
-                        ' Only a failure to build the e-mail returns False here. The message
+                        ' Only a failure to build or send the e-mail returns False here. The message
                         ' logged is generic.
                         If Me.Construir_EMail(pParam.Empresa, pParam.Sucursal) = False Then
                             Save_Msg(Me, "Enviar Email", "Enviar Prefactura")

@@ -388,11 +388,8 @@ Partial Public Class TPrefacProforma
         Try
             Dim xContenidoHtml As String
             xContenidoHtml = Construir_HTML(_DtDetalle)
-            ' The send result is ignored, so this returns True even when sending fails; only
-            ' _MsgError reflects the failure. An empty HTML body from a failed build is still
-            ' sent.
-            Call Enviar_Email(xContenidoHtml, pEmp_Id, pSuc_Id)
-            Return True
+            ' An empty HTML body from a failed build is still sent.
+            Return Enviar_Email(xContenidoHtml, pEmp_Id, pSuc_Id)
         Catch ex As Exception
             _MsgError = ex.Message
             Return False

@@ -33,7 +33,7 @@ Partial Public Class TInventario
                 Tabla.Col.Prefactura_Id = pPrefactura_Id
                 Tabla.Col.Usuario_Usa = pUsuario_Usa
 
-                If Tabla.Bloquear_Prefactura Then
+                If Not Tabla.Bloquear_Prefactura Then
                     MSG_Error = Tabla.MSG_Error
                 End If
             Else
@@ -59,7 +59,7 @@ Partial Public Class TInventario
                 Tabla.Col.Suc_Id = pSuc_Id
                 Tabla.Col.Prefactura_Id = pPrefactura_Id
 
-                If Tabla.Desbloquear_Prefactura Then
+                If Not Tabla.Desbloquear_Prefactura Then
                     MSG_Error = Tabla.MSG_Error
                 End If
             Else
