@@ -126,15 +126,6 @@ CREATE TABLE Monedero_Tarjetas_Mov (
     TipoDoc_Id int NULL
 )
 GO
-CREATE TABLE Monedero_Plan_Articulo (
-    Consecutivo int NOT NULL,
-    Emp_Id int NOT NULL,
-    Monedero_Id int NOT NULL,
-    Articulo_Id varchar(30) NOT NULL,
-    Monedero_Porcentaje varchar(20) NULL,
-    Monedero_Fec_Actualizacion datetime NULL
-)
-GO
 CREATE TABLE Esquema_Email_Uso (
     Email_Tipo int NOT NULL PRIMARY KEY,
     Email_Clasificacion varchar(50) NULL,
@@ -143,7 +134,7 @@ CREATE TABLE Esquema_Email_Uso (
     Email_Fecha_Actualizacion datetime NULL
 )
 GO
-ALTER TABLE Monedero_Plan ADD Monedero_Tipo int NULL
+ALTER TABLE Monedero_Plan ADD Monedero_Tipo int NULL DEFAULT 1
 GO
 ALTER TABLE Monedero_Plan ADD Monedero_Dias_Vigencia int NULL
 GO

@@ -1749,7 +1749,8 @@ CREATE TABLE Monedero_Plan_Articulos (
     Emp_id smallint NULL,
     Monedero_id int NULL,
     Articulo_id varchar(255) NULL,
-    Monedero_Porcentaje float NULL
+    Monedero_Porcentaje float NULL,
+    Consecutivo int NOT NULL DEFAULT 0
 )
 GO
 

@@ -34,6 +34,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
             Dim Proc As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
             Proc.Table = "Seg_Bitacora_Rol_Usuario"
             _Cols.Consecutivo = Me.GetNext_Identity
+            Proc.Into("Consecutivo", New WELVAVEX.AccesoDatos.TValue(_Cols.Consecutivo))
             Proc.Into("Bit_Tipo", New WELVAVEX.AccesoDatos.TValue(_Cols.Bit_Tipo))
             Proc.Into("Rol_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Rol_Id))
             Proc.Into("Usuario_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario_Id))

@@ -38,6 +38,7 @@ Partial Public Class TSegUsuario
             .Selected(New TField("A", "Usuario_Cuenta_Deshabilitada"))
             .Selected(New TField("A", "Usuario_Cuenta_Bloqueada"))
             .Selected(New TField("A", "Usuario_Cuenta_Bloqueada_Hasta"))
+            .Selected(New TField("A", "Usuario_Password_AES"))
             .Selected(New TField("B", "Vendedor_Id"))
 
             .From(New TFrom("Seg_Usuario", "A", True))
@@ -69,6 +70,7 @@ Partial Public Class TSegUsuario
                     ' call cannot survive.
                     .Mensaje = ""
                     .Cuenta_Bloqueada_Hasta = mConsulta.Data.Rows(0)("Usuario_Cuenta_Bloqueada_Hasta")
+                    .Password_AES = mConsulta.Data.Rows(0)("Usuario_Password_AES")
 
                     ' A null Vendedor_Id becomes 0. The check near the end treats 0 as no linked
                     ' salesperson.

@@ -679,6 +679,9 @@ Partial Public Class TSeguridad
            Dim mResultado As DataSet = Nothing
            If Me.ValidarConexion(pConexion) Then
                Dim mMnuRol As New TSegMenuXRol(Me._Transaccion.Conexion)
+               mMnuRol.Col.Modulo_Id = pParam.Modulo
+               mMnuRol.Col.Menu_Id = pParam.Menu
+               mMnuRol.Col.Rol_Id = pParam.Rol
                If mMnuRol.List(pParam) Then
                    mResultado = mMnuRol.Data
                Else

@@ -125,7 +125,7 @@ Namespace WELVAVEX.PlanLealtad
                 pSql.Selected(New TField("A", "Monedero_Fec_Actualizacion"))
                 pSql.Selected(New TField("B", "Articulo_Nombre"))
 
-                pSql.From(New TFrom("Monedero_Plan_Articulo", "A", True))
+                pSql.From(New TFrom("Monedero_Plan_Articulos", "A", True))
                 pSql.From(New TFrom("Articulo", "B", True))
 
                 pSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
@@ -165,7 +165,7 @@ Namespace WELVAVEX.PlanLealtad
                 For Each regPlan_Articulo As TRegListaPlan In pLstArticulosPlan
                     Dim pSql As New TInsert(Me._Transaccion.Conexion)
                     regPlan_Articulo.Consecutivo = GetNext_Identity()
-                    pSql.Table = "Monedero_Plan_Articulo"
+                    pSql.Table = "Monedero_Plan_Articulos"
                     pSql.Into("Consecutivo", New TValue(regPlan_Articulo.Consecutivo))
                     pSql.Into("Emp_Id", New TValue(regPlan_Articulo.Emp_Id))
                     pSql.Into("Monedero_Id", New TValue(regPlan_Articulo.Monedero_Id))

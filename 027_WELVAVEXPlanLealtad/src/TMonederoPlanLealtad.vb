@@ -164,7 +164,7 @@ Namespace WELVAVEX.PlanLealtad
             Dim Lista As New TListaPlan(_Transaccion.Conexion)
             Lista.Col.Emp_Id = _Cols.Emp_Id
             Lista.Col.Monedero_Id = _Cols.Monedero_Id
-            Lista.Col.Tipo_Lista = "Articulo"
+            Lista.Col.Tipo_Lista = "Articulos"
             For Each Reg As TRegListaPlan In _Cols.Tipo_Lista_Monedero
                 Reg.Emp_Id = _Cols.Emp_Id
                 Reg.Monedero_Id = _Cols.Monedero_Id

@@ -142,7 +142,7 @@ Namespace WELVAVEX.PlanLealtad
 
         ''' <summary>
         ''' Computes, without saving, the bonus of each product: its total times the percentage of
-        ''' its article in the plan (Monedero_Plan_Articulo); Articulo is "Laboratorio-Articulo".
+        ''' its article in the plan (Monedero_Plan_Articulos); Articulo is "Laboratorio-Articulo".
         ''' Mov.Acumula gets the sum.
         ''' </summary>
         Public Function Consulta_Descuento(ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pCaja_Id As Integer, ByVal pPlan_Id As Integer,

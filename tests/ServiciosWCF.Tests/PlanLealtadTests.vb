@@ -29,7 +29,7 @@ Public Class RegistroPlanLealtad
 End Class
 
 Public Class PlanLealtadTests
-    Implements IClassFixture(Of RegistroPlanLealtad)
+    Implements IClassFixture(Of RegistroPlanLealtad), IClassFixture(Of RegistroSistemas)
 
     ' Cards are numbered from the clock so a run against a stand-in already used finds them free.
     Private Shared Siguiente As Integer = 1500000000 + CInt((DateTime.Now.Ticks \ 10000000) Mod 50000000) * 10
@@ -98,5 +98,59 @@ Public Class PlanLealtadTests
         Assert.Equal("", s.MonederoPlan_Anular(Token(), 1, id))
         Assert.False(s.MonederoPlan_Lista(Token(), 1).Single(Function(p) p.Monedero_Id = id).Activo)
         Assert.Empty(s.MonederoPlan_Lista("no-es-una-llave", 1))
+    End Sub
+
+    ' A plan made through the catalog's e-wallet screen (part 011), as the site makes them.
+    Private Function PlanDelSitio() As Integer
+        Dim datos As New TRegMonederoPlan
+        datos.Initialize()
+        datos.Emp_id = 1
+        datos.Nombre = "Plan 6060"
+        datos.Estado = True
+        datos.Desde = Today.AddDays(-1)
+        datos.Hasta = Today.AddYears(1)
+        datos.Limite_Uso = Today.AddYears(1)
+        datos.Hora_Inicio = Today
+        datos.Hora_Final = Today.AddDays(1).AddSeconds(-1)
+        Dim alta = New WCFCatalogoAux2().Monedero_Insert(Token(), datos)
+        Assert.StartsWith("ID:", alta)
+        Return CInt(alta.Substring(3))
+    End Function
+
+    <Fact>
+    Public Sub PlanDelSitio_ConDosArticulosAlDiez_BonificaLaVenta()
+        Dim llave = Token()
+        Dim plan = PlanDelSitio()
+        Dim articulos As New DataTable
+        articulos.Columns.Add("Id", GetType(String))
+        For Each nombre In {"A", "B"}
+            Dim articulo As New TRegArticulo
+            articulo.Initialize()
+            articulo.Emp_Id = 1
+            articulo.Articulo_Id = "P6060" & nombre & "-" & plan
+            articulo.Nombre = "Articulo 6060 " & nombre
+            articulo.Articulo_Nuevo_Eco_FecInicial = Today
+            articulo.Articulo_Nuevo_Eco_FecFinal = Today
+            Assert.Equal("ID:" & articulo.Articulo_Id, New WCFCatalogo().Articulo_Insert(llave, articulo))
+            articulos.Rows.Add(articulo.Articulo_Id)
+        Next
+        Dim ds As New DataSet
+        ds.Tables.Add(articulos)
+        Assert.Equal("", New WCFCatalogoAux2().Monedero_Salvar_Articulos(llave, 1, plan, 10, ds))
+        Siguiente += 1
+        Assert.Equal("", New WCFPlanLealtad().Monedero_Tarjeta_Activacion_Monto(llave, 1, plan, Siguiente, Siguiente, 0, 1, 0, "Prueba 6060"))
+        ' Two articles of the plan (100 and 50) and one outside it (40): 10% of 150.
+        Dim venta As New List(Of ClsProducto) From {
+            New ClsProducto With {.Articulo = "1-P6060A-" & plan, .PrecioTotal = 100},
+            New ClsProducto With {.Articulo = "1-P6060B-" & plan, .PrecioTotal = 50},
+            New ClsProducto With {.Articulo = "1-OTRO6060", .PrecioTotal = 40}}
+        Dim mov = New WCFPlanLealtad().Monedero_Tarjeta_Bonifica(llave, 1, 1, 1, plan, CStr(Siguiente), 6060, venta)
+        Assert.Equal(15.0, mov.Acumula)
+    End Sub
+
+    <Fact>
+    Public Sub PlanDelSitio_SeListaPorSuTipo()
+        Dim plan = PlanDelSitio()
+        Assert.Contains(New WCFPlanLealtad().MonederoPlan_Lista_x_TipoPlan(Token(), 1, TTipoPlanMonedero.Monedero, False), Function(p) p.Monedero_Id = plan)
     End Sub
 End Class

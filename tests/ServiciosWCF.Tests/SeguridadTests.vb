@@ -28,7 +28,7 @@ Public Class RegistroMaestro
 End Class
 
 Public Class SeguridadTests
-    Implements IClassFixture(Of RegistroMaestro)
+    Implements IClassFixture(Of RegistroMaestro), IClassFixture(Of RegistroSistemas)
 
     Private Function Token() As String
         Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
@@ -192,5 +192,63 @@ Public Class SeguridadTests
         Dim cifrada = New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Encriptar_Llave(Token())
         Assert.Equal("admin", New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Login_App(1, cifrada).Login)
         Assert.Null(New WELVAVEX.ControlBussness.TSeguridad().Seg_Usuario_Login_App(1, "no-es-una-llave"))
+    End Sub
+
+    ' A user made through the site, with a password of its own (Rol 0, schedule 1 of the seed).
+    Private Function UsuarioDelSitio(llave As String, clave As String) As TRegSegUsuario
+        Dim usuario As New TRegSegUsuario
+        usuario.Initialize()
+        usuario.Nombre = "Usuario 6060"
+        usuario.Login = "u6060-" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        usuario.Password = clave
+        usuario.Puede_Cambiar_Pw = True
+        usuario.Fecha_Exp_Pw = Now.AddYears(1)
+        usuario.Horario = 1
+        Dim resp = New WCFSeguridad().Seg_Usuario_Insert(llave, 1, usuario)
+        Assert.StartsWith("ID:", resp)
+        usuario.Usuario_Id = CInt(resp.Substring(3))
+        Return usuario
+    End Function
+
+    <Fact>
+    Public Sub UsuarioDelSitio_Ingresa_SeLee_YCambiaSuClaveConBitacora()
+        Dim llave = Token()
+        Dim usuario = UsuarioDelSitio(llave, "Clave6060a")
+        Dim ingreso = New WCFSeguridad().Seg_Usuario_Login(1, usuario.Login, "Clave6060a", 0)
+        Assert.Equal("", ingreso.Mensaje)
+        Assert.False(String.IsNullOrEmpty(ingreso.Llave))
+        Assert.Equal(usuario.Login, New WCFSeguridad().Seg_Usuario_ListKey(llave, usuario.Usuario_Id).Login)
+        Assert.Equal("", New WCFSeguridad().Seg_Usuario_Cambiar_Password(usuario.Login, "Clave6060a", "Clave6060b"))
+        ' The history rule refuses the password just left; the accepted change is in the log.
+        Assert.NotEqual("", New WCFSeguridad().Seg_Usuario_Cambiar_Password(usuario.Login, "Clave6060b", "Clave6060a"))
+        Dim bitacora = New WELVAVEX.ControlBussness.TSeguridad().Seg_Bitacora_Rol_Usuario_Lista(llave, "U", "CLAVE", usuario.Usuario_Id)
+        Assert.Equal(usuario.Usuario_Id, bitacora.Single().Usuario_Id)
+    End Sub
+
+    <Fact>
+    Public Sub Agente_IngresaConSuClave_YUnaClaveErradaSeRechaza()
+        Dim llave = Token()
+        Dim usuario = UsuarioDelSitio(llave, "Agente6060a")
+        Assert.Equal("", New WCFCatalogo().Vendedor_x_Usuario_Insert(llave, New TRegVendedorxUsuario With {.Emp_Id = 1, .Usuario_Id = usuario.Usuario_Id, .Vendedor_Id = 1}))
+        Assert.Equal("", New WCFSeguridad().Seg_Usuario_Login_Agente(1, 1, usuario.Login, "Agente6060a").Mensaje)
+        Assert.NotEqual("", New WCFSeguridad().Seg_Usuario_Login_Agente(1, 1, usuario.Login, "Otra6060").Mensaje)
+    End Sub
+
+    <Fact>
+    Public Sub MenusDeUnRol_SeListan()
+        Dim llave = Token()
+        Dim rol = CInt(New WCFSeguridad().Seg_Rol_Insert(llave, New TRegSegRol With {.Nombre = "Rol 6060", .Padre = 1, .Nivel = 2}).Substring(3))
+        Call New WCFSeguridad().Seg_Menu_Delete(llave, 1, 5060)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert(llave, New TRegSegMenu With {.Modulo_Id = 1, .Menu_Id = 5060, .Nombre = "Menu 5060", .Nombre_Corto = "M5060", .Url = "", .Url_Busqueda = "", .Imagen = "", .Url_Detalle = ""}))
+        Dim permisos As New DataTable
+        permisos.Columns.Add("Modulo_Id", GetType(Integer))
+        permisos.Columns.Add("Menu_Id", GetType(Integer))
+        permisos.Columns.Add("Rol_Id", GetType(Integer))
+        permisos.Rows.Add(1, 5060, rol)
+        Dim ds As New DataSet
+        ds.Tables.Add(permisos)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert_Permisos_x_Rol(llave, ds))
+        Dim filas = New WCFSeguridad().Seg_Menu_x_Rol_List(llave, New ParamFilter With {.Modulo = 1, .Menu = 5060, .Rol = rol}).Tables(0)
+        Assert.Equal(rol, CInt(filas.Rows.Cast(Of DataRow)().Single()("Rol_Id")))
     End Sub
 End Class
