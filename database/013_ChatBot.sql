@@ -83,7 +83,7 @@ CREATE TABLE PV_Lista_Precios_Clientes (
     Emp_Id int NULL,
     ListaP_Id int NULL,
     Cliente_Id int NULL,
-    Cliente_Estado varchar(255) NULL,
+    Cliente_Estado varchar(255) NULL DEFAULT 'A',
     Cliente_Fec_Actualizacion datetime NULL
 )
 GO
@@ -95,7 +95,7 @@ CREATE TABLE PV_Lista_Precios_Detalle (
     ListaP_Id int NULL,
     Detalle_Codigo_EAN varchar(255) NULL,
     Detalle_Desc_Alterna varchar(255) NULL,
-    Detalle_Estado varchar(255) NULL,
+    Detalle_Estado varchar(255) NULL DEFAULT 'A',
     Detalle_Precio_Final int NULL,
     Detalle_Fec_Actualizacion datetime NULL
 )

@@ -1848,6 +1848,7 @@ GO
 
 -- TFacturaLinea.14.vb:10
 CREATE TABLE Promocion_Diaria (
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Promocion_Dia1 bit NULL,
     Promocion_Dia2 bit NULL,
     Promocion_Dia3 bit NULL,
@@ -1870,7 +1871,7 @@ GO
 
 -- TFacturaLinea.14.vb:27
 CREATE TABLE Promocion_Diaria_Sucursal (
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Promocion_Fec_Actualizacion datetime NULL,
     Emp_id smallint NULL,
     Suc_id smallint NULL,
@@ -1993,7 +1994,7 @@ GO
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen_Sucursal (
     Promocion_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
     Promocion_Id int NULL
