@@ -1934,6 +1934,7 @@ GO
 
 -- TFacturaLinea.13.vb:171
 CREATE TABLE Promocion_Volumen (
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Promocion_Fec_Actualizacion datetime NULL,
     Promocion_Dia1 bit NULL,
     Promocion_Dia2 bit NULL,
@@ -1962,7 +1963,7 @@ GO
 -- TFacturaLinea.13.vb:184
 CREATE TABLE Promocion_Volumen_Articulo (
     Promocion_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
     Articulo_id varchar(255) NULL
@@ -1972,7 +1973,7 @@ GO
 -- TFacturaLinea.13.vb:292
 CREATE TABLE Promocion_Volumen_Cliente (
     Promocion_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Cliente_Id int NULL
@@ -1983,7 +1984,7 @@ GO
 CREATE TABLE Promocion_Volumen_Rango (
     Rango_Id int NULL,
     Promocion_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Emp_id smallint NULL,
     Promocion_ID int NULL,
     Rango_Cantidad float NULL,
@@ -2006,7 +2007,7 @@ GO
 CREATE TABLE Promocion_Volumen_Tipo_Cliente (
     Promocion_Activo bit NULL,
     Promocion_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Emp_id smallint NULL,
     Promocion_Id int NULL,
     Tipo_Cliente_Id int NULL

@@ -52,7 +52,7 @@ Public Class CatalogoComercialTests
     End Sub
 
     <Fact>
-    Public Sub PromocionVolumen_SusSucursalesSeLeen()
+    Public Sub PromocionVolumen_SusSucursalesSeLeenYSeBorra()
         Dim llave = Token()
         Dim promocionId = Id(New WCFCatalogoAux().Promocion_Volumen_Insert(llave, New TRegPromocionVolumen With {.Emp_Id = Emp, .Nombre = "Volumen 6161"}))
         Dim sucursales As New List(Of TRegPromoVolumenSucursal) From {
@@ -61,6 +61,8 @@ Public Class CatalogoComercialTests
         Assert.Equal("", New WCFCatalogoAux().Promocion_Volumen_Salvar_Localizacion(llave, sucursales))
         Dim leidas = New WCFCatalogoAux().Promocion_Volumen_Obtener_Localizacion(llave, Emp, promocionId)
         Assert.Equal({1, 2}, leidas.Select(Function(s) s.Sucursal_Id).OrderBy(Function(s) s).ToArray())
+        Assert.Equal("", New WCFCatalogoAux().Promocion_Volumen_Delete(llave, Emp, promocionId))
+        Assert.Empty(New WCFCatalogoAux().Promocion_Volumen_Obtener_Localizacion(llave, Emp, promocionId))
     End Sub
 
     <Fact>
