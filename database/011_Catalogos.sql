@@ -3024,7 +3024,6 @@ CREATE TABLE Descuento_Venta_Sucursal (
     Consecutivo int NULL,
     Articulo_Activo_Venta bit NULL,
     Articulo_Id varchar(50) NULL,
-    Descuento_Porcentaje float NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
 )
 GO
