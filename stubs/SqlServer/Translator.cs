@@ -258,6 +258,7 @@ static class Translator
         }
         StringAliases(t);
         ForXmlPath(t);
+        UnionDistinct(t);
         UnionNumbers(t);
         // ISNULL('a', 'b'): two literals are of unknown type to PostgreSQL, the first is text as in SQL Server
         for (int i = 0; i < t.Count; i++)
@@ -482,16 +483,41 @@ static class Translator
         {
             if (t[i].IsSym("(")) depth++;
             else if (t[i].IsSym(")")) { depth--; while (depths.Count > 0 && depths.Peek() > depth) depths.Pop(); }
-            else if (t[i].Is("select") && Prev(t, i) is int p && p >= 0 && t[p].IsAny("union", "all"))
-            {
-                depths.Push(depth);
-                // DISTINCT after UNION (not ALL) is the union's own; PostgreSQL would type that SELECT's literals as text
-                if (t[p].Is("union") && NextTok(t, i).Is("distinct")) t.RemoveAt(Next(t, i));
-            }
+            else if (t[i].Is("select") && Prev(t, i) is int p && p >= 0 && t[p].IsAny("union", "all")) depths.Push(depth);
             else if (depths.Count > 0 && depths.Peek() == depth && t[i].IsAny("from", "where", "union", "group", "order", "having")) depths.Pop();
             else if (depths.Count > 0 && depths.Peek() == depth && t[i].Kind == K.Num && (t[Prev(t, i)].IsSym(",") || t[Prev(t, i)].Is("select"))
                      && Next(t, i) is int n && n >= 0 && (t[n].IsSym(",") || t[n].Kind == K.Word || t[n].Kind == K.Quoted))
                 t[i] = Raw("'" + t[i].Text + "'");
+        }
+    }
+
+    // SELECT ... UNION [ALL] SELECT DISTINCT ...: PostgreSQL types the literals of a DISTINCT SELECT as text before the union
+    // gives them the first SELECT's types (SQL Server converts them), so that SELECT groups by its other items instead
+    static void UnionDistinct(List<Tok> t)
+    {
+        for (int i = 0; i < t.Count; i++)
+        {
+            int p = Prev(t, i), d = Next(t, i), from = -1, end = t.Count;
+            if (!t[i].Is("select") || p < 0 || !t[p].IsAny("union", "all") || d < 0 || !t[d].Is("distinct") || NextTok(t, d).Is("top")) continue;
+            for (int j = d + 1, depth = 0; j < t.Count && end == t.Count; j++)
+            {
+                if (t[j].IsSym("(")) depth++;
+                else if (t[j].IsSym(")") && --depth < 0) end = j;
+                else if (depth == 0 && from < 0 && t[j].Is("from")) from = j;
+                else if (depth == 0 && from > 0 && t[j].IsAny("union", "order", "group", "having")) end = j;
+            }
+            if (from < 0 || end < t.Count && t[end].IsAny("group", "having")) continue;
+            bool Literal((int From, int To) a)
+            {
+                int f = Next(t, a.From - 1), n = Next(t, f);
+                if (n >= 0 && n < a.To && t[n].Is("as")) n = Next(t, n);
+                if (n >= 0 && n < a.To && t[n].Kind is K.Word or K.Quoted) n = Next(t, n);
+                return t[f].Kind is K.Num or K.Str && (n < 0 || n >= a.To);
+            }
+            var keys = Arguments(t, d, from).Select((a, n) => Literal(a) ? 0 : n + 1).Where(n => n > 0).ToList();
+            if (keys.Count == 0) continue;
+            t.Insert(end, Raw(" GROUP BY " + string.Join(", ", keys) + " "));
+            t.RemoveAt(d);
         }
     }
 
