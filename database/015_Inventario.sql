@@ -225,8 +225,8 @@ CREATE TABLE INV_Conteo_Encabezado (
     Conteo_Estado varchar(10) NULL,
     Conteo_Fecha_Aplica datetime NULL,
     Conteo_Usuario_Aplica int NULL,
-    Mov_Id_Entrada int NULL,
-    Mov_Id_Salida int NULL,
+    Mov_Id_Entrada int NULL DEFAULT 0,
+    Mov_Id_Salida int NULL DEFAULT 0,
     Conteo_Tipo_TF int NULL,
     PRIMARY KEY (Emp_id, Suc_id, Bodega_id, Conteo_Tipo, Conteo_id)
 )

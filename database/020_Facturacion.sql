@@ -518,7 +518,7 @@ CREATE TABLE Caja_Cierre_Retiro_Monedas (
     Retiro_id int NULL,
     Moneda_id int NULL,
     Moneda_Monto float NULL,
-    Moneda_Cambio varchar(255) NULL
+    Moneda_Cambio float NULL
 )
 GO
 

@@ -192,6 +192,16 @@ Partial Public Class TInventario
 
             If ValidarConexion(pConexion) Then
                 Dim Obj As New TCola_Picking(_Transaccion.Conexion)
+                ' List filters on the record's keys: they come from the filter.
+                With Obj.Col
+                    .Emp_id = pParam.Empresa
+                    .Cedi_id = pParam.CEDI
+                    .Suc_id = pParam.Sucursal
+                    .Caja_id = pParam.Caja
+                    .TipoDoc = pParam.TipoDoc
+                    .Origen = pParam.TipoElemento
+                    .Pedido_id = pParam.Pedido
+                End With
 
                 If Obj.List(pParam) Then
                     ' An ADO.NET DataSet is disconnected, so closing the connection in Finally
@@ -377,6 +387,16 @@ Partial Public Class TInventario
         Try
             If ValidarConexion(pConexion) Then
                 Dim Obj As New TCola_Picking_Impresor(_Transaccion.Conexion)
+                With Obj.Col
+                    .Emp_id = pParam.Empresa
+                    .Cedi_id = pParam.CEDI
+                    .Suc_id = pParam.Sucursal
+                    .Caja_id = pParam.Caja
+                    .TipoDoc = pParam.TipoDoc
+                    .Origen = pParam.TipoElemento
+                    .Pedido_id = pParam.Pedido
+                    .Impresor_id = CInt(pParam.Id)
+                End With
                 If Obj.List(pParam) Then
                     vData = Obj.Data
                 Else
@@ -956,6 +976,9 @@ Partial Public Class TInventario
         Try
             If ValidarConexion(pConexion) Then
                 Dim Obj As New TPedidoEspecial(_Transaccion.Conexion)
+                Obj.Col.Emp_Id = pParam.Empresa
+                Obj.Col.Suc_Id = pParam.Sucursal
+                Obj.Col.Pedido_Id = pParam.Pedido
 
                 If Obj.List(pParam) Then
                     vData = Obj.Data

@@ -372,7 +372,6 @@ Public Class TPedidoEspecial
 
                 sql.SetValue("Cliente_Id", New TValue(row.Item("Cliente_Id")))
                 sql.SetValue("Pedido_Estado", New TValue(row.Item("Pedido_Estado")))
-                sql.SetValue("Pedido_Fecha_Crea", New TValue(row.Item("Pedido_Fecha_Crea")))
                 ' A plain edit stamps the creation user and the current time. Under Aplicar, the
                 ' apply user and time are written instead.
                 If _Aplicar = False Then

@@ -1,0 +1,168 @@
+Imports System.Data.SqlClient
+Imports WELVAVEX.AccesoTablas
+Imports Xunit
+Imports ServiciosWCF
+
+''' <summary>
+''' Counts, stock by branch, special orders, picking queue, demand and deposits of WCFInventario and
+''' WCFInventarioAux, through the services as the site creates them. Companies 62000-62999 from a random start.
+''' </summary>
+Public Class InventarioConteoColasTests
+    Implements IClassFixture(Of RegistroInventario)
+
+    Private Shared _Ultima As Integer = 62000 + New Random().Next(0, 900)
+
+    Private Shared Function Empresa_Nueva() As Integer
+        Return Threading.Interlocked.Increment(_Ultima)
+    End Function
+
+    Private Shared Function Escalar(pSql As String, ParamArray pValores() As Object) As Object
+        Using vConexion As New SqlConnection(RegistroMaestro.Cadena)
+            vConexion.Open()
+            Dim vComando As New SqlCommand(pSql, vConexion)
+            For i As Integer = 0 To pValores.Length - 1
+                vComando.Parameters.AddWithValue("@p" & i, pValores(i))
+            Next
+            Return vComando.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function Token() As String
+        Return New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+    End Function
+
+    ' An article the site makes in the catalogue, in branch 1 and in its warehouse 1 with the stock given.
+    Private Shared Sub Articulo(pLlave As String, pEmp As Integer, pArticulo As String, pExistencia As Double)
+        Dim vArticulo As New TRegArticulo
+        vArticulo.Initialize()
+        vArticulo.Emp_Id = pEmp
+        vArticulo.Articulo_Id = pArticulo
+        vArticulo.Nombre = "Articulo " & pArticulo
+        vArticulo.Articulo_Nuevo_Eco_FecInicial = Today
+        vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.Equal("ID:" & pArticulo, New WCFCatalogo().Articulo_Insert(pLlave, vArticulo))
+        Assert.Equal("", New WCFCatalogoAux().AXS_Insert(pLlave, New TRegArticuloXSucursal With {.Emp_Id = pEmp, .Suc_Id = 1, .Articulo_Id = pArticulo, .Activo = True}))
+        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(pLlave, New TRegArticuloXBodega With {.Emp_Id = pEmp, .Suc_Id = 1, .Bodega_Id = 1, .Articulo_Id = pArticulo, .Activo = True, .Existencia = pExistencia}))
+    End Sub
+
+    ' Physical counts: a count of two articles opened by the site is read back, printed and its differences listed.
+    <Fact>
+    Public Sub Conteo_DeDosArticulos_SeLeeImprimeYListaDiferencias()
+        Dim vLlave = Token()
+        Dim vEmp = Empresa_Nueva()
+        Articulo(vLlave, vEmp, "C1", 5)
+        Articulo(vLlave, vEmp, "C2", 7)
+        Dim vServicio As New WCFInventario()
+        Dim vConteo = vServicio.ConteoProductos_Toma_Fisica(vLlave, "<?xml version=""1.0""?><Toma><Empresa Id=""" & vEmp & """/><Sucursales Id=""1""/>" &
+                                                            "<Bodega Id=""1""/><Artículo Id=""C1""/><Artículo Id=""C2""/><Tipo_TF Id=""1""/></Toma>")
+        Assert.True(IsNumeric(vConteo), vConteo)
+        Dim vLeido = vServicio.ConteoProductos_ListKey(vLlave, vEmp, 1, 1, 0, CInt(vConteo))
+        Assert.NotNull(vLeido)
+        Assert.Equal(0, vLeido.Mov_Id_Entrada)
+        Assert.Equal(2, vServicio.ConteoProductos_Imprimir(vLlave, vEmp, 1, 1, 0, CInt(vConteo)).Tables(0).Rows.Count)
+        Assert.NotNull(vServicio.ConteoProductos_Imprimir_Diferencia_General(vLlave, vEmp, 1, 1, 0, CInt(vConteo)))
+        Assert.NotNull(vServicio.ConteoProductos_Imprimir_Diferencia_Conteo(vLlave, vEmp, 1, 1, 0, CInt(vConteo)))
+    End Sub
+
+    ' Stock by branch: an article's stock in the branch is read.
+    <Fact>
+    Public Sub Articulo_ExistenciaPorSucursal()
+        Dim vLlave = Token()
+        Dim vEmp = Empresa_Nueva()
+        Articulo(vLlave, vEmp, "S1", 6)
+        Dim vArticulo = New WCFInventario().Articulo_ListKeyXSucursal(vLlave, vEmp, 1, "S1")
+        Assert.NotNull(vArticulo)
+        Assert.Equal(6.0, vArticulo.Existencia)
+    End Sub
+
+    ' Special orders: a saved order is changed and then listed by its key with the change.
+    <Fact>
+    Public Sub PedidoEspecial_ModificadoYListado()
+        Dim vEmp = Empresa_Nueva()
+        Dim vPedido As New Data.DataSet
+        Dim vEncabezado = vPedido.Tables.Add("Encabezado")
+        For Each vColumna In {"Emp_Id", "Suc_Id", "Cliente_Id", "Pedido_Estado", "Pedido_Usuario_Crea", "Pedido_Usuario_Aplica", "Pedido_Fecha_Vencimiento"}
+            vEncabezado.Columns.Add(vColumna, If(vColumna = "Pedido_Estado", GetType(String), If(vColumna = "Pedido_Fecha_Vencimiento", GetType(Date), GetType(Integer))))
+        Next
+        vEncabezado.Rows.Add(vEmp, 1, 9, "PE", 1, 0, New Date(2031, 6, 1))
+        Dim vDetalle = vPedido.Tables.Add("Detalle")
+        vDetalle.Columns.Add("Articulo_Id") : vDetalle.Columns.Add("Articulo_Nombre") : vDetalle.Columns.Add("Detalle_TipoLinea") : vDetalle.Columns.Add("Detalle_Cantidad", GetType(Double))
+        vDetalle.Rows.Add("A-1", "Arroz", "N", 2.0)
+        Dim vLlave = Token()
+        Dim vServicio As New WCFInventarioAux()
+        Assert.Equal("ID:1", vServicio.Pedidos_Esp_Insert(vLlave, vPedido))
+
+        Dim vLeido = vServicio.Pedidos_Esp_ListKey(vLlave, vEmp, 1, 1)
+        vLeido.Tables("Encabezado").Rows(0)("Cliente_Id") = 12
+        Assert.Equal("", vServicio.Pedidos_Esp_Update(vLlave, vLeido))
+        Dim vLista = vServicio.Pedidos_Esp_List(vLlave, New ParamFilter With {.Empresa = vEmp, .Sucursal = 1, .Pedido = 1})
+        Assert.Equal(12L, CLng(Assert.Single(vLista.Tables(0).Rows.Cast(Of Data.DataRow))("Cliente_Id")))
+    End Sub
+
+    ' Picking queue: a queued order gets its number, is read by its key and listed by the same key as filter.
+    <Fact>
+    Public Sub ColaPicking_LeidaPorLlaveYListada()
+        Dim vEmp = Empresa_Nueva()
+        Dim vLlave = Token()
+        Dim vServicio As New WCFInventarioAux()
+        Assert.Equal("", vServicio.INV_Cola_Picking_Insert(vLlave, New TRegCola_Picking With {.Emp_id = vEmp, .Cedi_id = 1, .Suc_id = 2, .Caja_id = 3,
+            .TipoDoc = 4, .Origen = 5, .Pedido_id = 6, .Tipo = 1, .PreFactura_id = 0, .Cliente_id = 8, .Estado = 0}))
+        Dim vCola = vServicio.INV_Cola_Picking_ListKey(vLlave, vEmp, 1, 2, 3, 4, 5, 6)
+        Assert.NotNull(vCola)
+        Assert.True(vCola.Consecutivo > 0)
+        Dim vLista = vServicio.INV_Cola_Picking_List(vLlave, New ParamFilter With {.Empresa = vEmp, .CEDI = 1, .Sucursal = 2, .Caja = 3, .TipoDoc = 4, .TipoElemento = 5, .Pedido = 6})
+        Assert.Equal(8L, CLng(Assert.Single(vLista.Tables(0).Rows.Cast(Of Data.DataRow))("Cliente_id")))
+    End Sub
+
+    ' Demand: an unsupplied quantity the site records is listed with its number.
+    <Fact>
+    Public Sub Demanda_ListadaConSuNumero()
+        Dim vLlave = Token()
+        Dim vEmp = Empresa_Nueva()
+        Articulo(vLlave, vEmp, "D1", 0)
+        Dim vDatos As New Data.DataSet
+        Dim vTabla = vDatos.Tables.Add("Negados")
+        vTabla.Columns.Add("Codigo") : vTabla.Columns.Add("Cantidad", GetType(Double)) : vTabla.Columns.Add("Usuario")
+        vTabla.Rows.Add("D1", 4.0, "admin")
+        Dim vServicio As New WCFInventarioAux()
+        Assert.Equal("", vServicio.Inv_Demanda_Insert(vLlave, vEmp, 1, vDatos))
+        Dim vFila = Assert.Single(vServicio.Inv_Demanda_List(vLlave, New ParamFilter With {.Empresa = vEmp, .Sucursal = 1}).Tables(0).Rows.Cast(Of Data.DataRow))
+        Assert.True(CLng(vFila("Id")) > 0)
+    End Sub
+
+    ' Deposits: the applied withdrawals of a foreign currency are listed without error.
+    <Fact>
+    Public Sub Deposito_RetirosAplicadosEnMonedaExtranjera()
+        Dim vRetiros = New WCFInventarioAux().Deposito_Retiros_Aplicados(Token(), New ParamFilter With {.Empresa = Empresa_Nueva(), .Sucursal = 1, .Moneda = 2})
+        Assert.NotNull(vRetiros)
+        Assert.Equal("", vRetiros.msgError)
+    End Sub
+    ' An order of branch 1 applied to the distribution centre 1 with one line, as the CEDI picks it.
+    Private Shared Sub Pedido_Aplicado(pEmp As Integer, pPedido As Integer)
+        Escalar("Insert Into Pedido_Encabezado (Emp_Id, Suc_Id, Pedido_Id, CEDI_Id, Bodega_Cedi, Pedido_Tipo, Pedido_Prefactura, Pedido_Costo_Bruto, Pedido_Descuento, " &
+                "Pedido_Impuesto, Pedido_Costo_Neto, Pedido_Estado, Pedido_Usuario_Crea, Pedido_Fecha_Crea, Pedido_Fecha_Aplica, Pedido_Usuario_Aplica, Pedido_Fecha_Anula, " &
+                "Pedido_Usuario_Anula, Pedido_Fecha_Prepara, Pedido_Usuario_Prepara, Pedido_Lineas, Pedido_Cantidad, Pedido_Costo_Neto_Dolar, Pedido_Tipo_Transito, " &
+                "Pedido_Observacion, Pedido_Sugerido, Tipo_PVD, Pedido_Saldo_CEDI, Pedido_Estado_Interfaz, Tipo_Articulo_Id) " &
+                "Values (@p0, 1, @p1, 1, 1, 1, 0, 10, 0, 0, 10, 'AP', 1, @p2, @p2, 1, @p2, 0, @p2, 1, 1, 2, 0, 'N', '', 0, 0, 0, 'NA', 1)", pEmp, pPedido, New Date(2031, 6, 1))
+        Escalar("Insert Into Pedido_Detalle (Emp_Id, Suc_Id, Pedido_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Estado, Detalle_Costo_Bruto, Detalle_Descuento, " &
+                "Detalle_Impuesto, Detalle_Costo_Neto) Values (@p0, 1, @p1, 1, 'P1', 2, 'AP', 5, 0, 0, 5)", pEmp, pPedido)
+    End Sub
+
+    ' CEDI dispatch: an applied order is picked as not dispatched; the picking of another one records its start.
+    <Fact>
+    Public Sub Despacho_PedidoNoDespachado_YTiempoDeOtro()
+        Dim vEmp = Empresa_Nueva()
+        Dim vLlave = Token()
+        Articulo(vLlave, vEmp, "P1", 10)
+        Pedido_Aplicado(vEmp, 1)
+        Pedido_Aplicado(vEmp, 2)
+        Assert.Equal("", New WCFInventario().Pedido_NoDespachar(vLlave, vEmp, 1, 1, 1))
+        Assert.Equal("NO", Escalar("Select Desp_Estado From Inv_Despacho_Encabezado Where Emp_Id = @p0 And Pedido_Id = 1", vEmp))
+
+        Assert.Equal("Picking", New WCFInventario().Pedido_Despacho_PickingList(vLlave, vEmp, 1, 2, False, 1).Tables(0).TableName)
+        Dim vTiempo As New TRegDespachoTiempo With {.Emp_Id = vEmp, .CEDI_Id = 1, .Suc_Id = 1, .Pedido_Id = 2, .SubPedido_Id = 1,
+            .Estado = "IN", .Usuario = "admin", .Password = "Welvavex1"}
+        Assert.Equal("", New WCFInventarioAux().Inv_Despacho_Tiempo_Insert(vLlave, vTiempo))
+        Assert.Equal("IN", Escalar("Select Desp_Estado_Despacho From Inv_Despacho_Encabezado Where Emp_Id = @p0 And Pedido_Id = 2", vEmp))
+    End Sub
+End Class
