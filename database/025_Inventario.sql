@@ -1426,7 +1426,7 @@ CREATE TABLE Inv_Cola_Picking (
     Pedido_Tipo int NULL,
     PreFactura_id bigint NULL,
     Cola_Estado int NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- Inv_Cola_Picking_Impresor: first read at TCola_Picking_Impresor.vb.
@@ -1621,7 +1621,7 @@ CREATE TABLE Inv_Demanda (
     Demanda_Cantidad float NULL,
     Demanda_Usuario varchar(200) NULL,
     Demanda_Fecha datetime NULL,
-    Demanda_Id bigint NULL
+    Demanda_Id bigint IDENTITY(1,1) NOT NULL
 )
 GO
 -- Inv_Despacho_Instruccion: first read at TOrdenLocal.7.vb.
@@ -2708,7 +2708,8 @@ BEGIN
     IF NOT EXISTS (SELECT 1 FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
                    AND ISNULL(Boleta_Estado, '') NOT IN ('AP', 'AN'))
         RETURN;
-    SELECT @Orden_Id = Orden_Id FROM Boleta_Exterior_Encabezado WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
+    SELECT @Orden_Id = C.Orden_Id FROM Boleta_Exterior_Encabezado B JOIN Calculo_Encabezado C ON C.Emp_Id = B.Emp_Id AND C.Suc_Id = B.Suc_Id AND C.Calculo_Id = B.Calculo_Id
+    WHERE B.Emp_Id = @Emp_Id AND B.Suc_Id = @Suc_Id AND B.Bodega_Id = @Bodega_Id AND B.Boleta_Id = @Boleta_Id
     UPDATE Boleta_Exterior_Detalle SET Detalle_Costo_Neto = (SELECT MAX(C.Detalle_Costo_Unitario) FROM Calculo_Detalle C
             WHERE C.Emp_Id = @Emp_Id AND C.Suc_Id = @Suc_Id AND C.Calculo_Id = @Calculo_Id AND C.Articulo_Id = Boleta_Exterior_Detalle.Articulo_Id)
     WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Bodega_Id = @Bodega_Id AND Boleta_Id = @Boleta_Id
@@ -3246,10 +3247,13 @@ BEGIN
     WHERE Emp_Id = @Emp_Id AND CEDI_Id = @Cedi_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
     INSERT INTO Inv_Despacho_Encabezado (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Bodega_CEDI, Desp_Tipo, Desp_Subtotal, Desp_Descuento, Desp_Impuesto,
         Desp_Total, Desp_Comentario, Desp_Estado, Desp_Original_Lineas, Desp_Original_Cantidad, Desp_Despachado_Lineas, Desp_Despachado_Cantidad,
-        Desp_Fecha_Prepara, Desp_Usuario_Prepara, Desp_Impreso)
+        Desp_Fecha_Prepara, Desp_Usuario_Prepara, Desp_Impreso, Guia_id, Cliente_Id, Desp_Precio_Total, Desp_Fecha_Auditoria, Desp_Usuario_Auditoria,
+        Desp_Fecha_Aplicado, Desp_Usuario_Aplica, Desp_Fecha_Transporte, Desp_Fecha_Recibido, Desp_Fecha_Anulado, Desp_Usuario_Anula, Desp_Fecha_Activado,
+        Desp_Usuario_Activa, Desp_Impreso_Fecha, Desp_Usuario_Despacha, Desp_Estado_Despacho, Desp_Usuario_Conteo)
     SELECT @Emp_Id, @Cedi_Id, @Suc_Id, @Pedido_Id, @SubPedido_Id, @Bodega_Cedi, 1, SUM(Detalle_Cantidad * ISNULL(Detalle_Costo_Bruto, 0)),
         SUM(Detalle_Cantidad * ISNULL(Detalle_Descuento, 0)), SUM(Detalle_Cantidad * ISNULL(Detalle_Impuesto, 0)), SUM(Detalle_Cantidad * ISNULL(Detalle_Costo_Neto, 0)),
-        'Picking list', 'PR', COUNT(*), SUM(Detalle_Cantidad), 0, 0, GETDATE(), @Usuario_Id, 0
+        'Picking list', 'PR', COUNT(*), SUM(Detalle_Cantidad), 0, 0, GETDATE(), @Usuario_Id, 0, 0, 0, 0, '19000101', 0,
+        '19000101', 0, '19000101', '19000101', '19000101', 0, '19000101', 0, '19000101', 0, 'NO', 0
     FROM Pedido_Detalle WHERE Emp_Id = @Emp_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id
     INSERT INTO Inv_Despacho_Detalle (Emp_Id, CEDI_Id, Suc_Id, Pedido_Id, SubPedido_Id, Detalle_Id, Articulo_Id, Detalle_Fecha, Detalle_Bulto, Detalle_Cantidad_Pedida,
         Detalle_Cantidad_Auditada, Detalle_Costo_Bruto_Ped, Detalle_Descuento_Ped, Detalle_Impuesto_Ped, Detalle_Costo_Neto_Ped, Detalle_Estado)
