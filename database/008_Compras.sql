@@ -481,7 +481,7 @@ BEGIN
         INSERT INTO Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Agencia_Id, Orden_Descuento_Global, Orden_Observacion, Orden_Costo_Bruto,
             Orden_Descuento, Orden_ProntoPago, Orden_Impuesto, Orden_Gasto, Orden_Bonificacion_Monto, Orden_Costo_Neto, Orden_Estado, Orden_Consignacion,
             Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Tipo_Transito, Prov_distribuye, Orden_Fecha_Entrada_Estimada, Orden_Descuento_Financiero,
-            Orden_Dias_Descuento_Financiero, Orden_Contador)
+            Orden_Dias_Descuento_Financiero, Orden_Contador, Orden_Fecha_Aplica, Orden_Usuario_Aplica, Orden_Fecha_Anula, Orden_Usuario_Anula)
         SELECT @Emp_Id, G.Suc_ID,
             ISNULL((SELECT MAX(O.Orden_Id) FROM Orden_Local_Encabezado O WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = G.Suc_ID), 0)
                 + ROW_NUMBER() OVER (PARTITION BY G.Suc_ID ORDER BY G.Proveedor_ID),
@@ -490,7 +490,7 @@ BEGIN
             'Sugerido ' + CAST(@Sugerido_Id AS varchar(20)), G.Bruto, G.Descuento, 0, 0, 0, 0, G.Bruto - G.Descuento, 'GU',
             ISNULL((SELECT E.Sugerido_Consignacion FROM Sugerido_Encabezado E WHERE E.Emp_ID = @Emp_Id AND E.Sugerido_ID = @Sugerido_Id), 0),
             @Ahora, @Usuario_Id, 'N', 0, ISNULL(N.Sugerido_Fecha_Entrada_Estimada, @Fecha_Entrega), ISNULL(N.Sugerido_Descuento_Financiero, 0),
-            ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0
+            ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0, @Ahora, @Usuario_Id, '19000101', 0
         FROM (SELECT D.Suc_ID, D.Proveedor_ID, SUM(D.Cantidad * ISNULL(D.Costo, 0)) AS Bruto, SUM(D.Cantidad * ISNULL(D.Costo, 0) * ISNULL(D.Descuento, 0) / 100) AS Descuento
               FROM Sugerido_Detalle D LEFT JOIN Proveedor V ON V.Emp_Id = D.Emp_ID AND V.Prov_Id = D.Proveedor_ID
               WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Cantidad > 0 AND ISNULL(V.Prov_Extranjero, 0) = 0
@@ -562,7 +562,7 @@ BEGIN
     INSERT INTO Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Agencia_Id, Orden_Descuento_Global, Orden_Observacion, Orden_Costo_Bruto,
         Orden_Descuento, Orden_ProntoPago, Orden_Impuesto, Orden_Gasto, Orden_Bonificacion_Monto, Orden_Costo_Neto, Orden_Estado, Orden_Consignacion,
         Orden_Fecha_Crea, Orden_Usuario_Crea, Orden_Tipo_Transito, Prov_distribuye, Orden_Fecha_Entrada_Estimada, Orden_Descuento_Financiero,
-        Orden_Dias_Descuento_Financiero, Orden_Contador)
+        Orden_Dias_Descuento_Financiero, Orden_Contador, Orden_Fecha_Aplica, Orden_Usuario_Aplica, Orden_Fecha_Anula, Orden_Usuario_Anula)
     SELECT @Emp_Id, N.Sugerido_Cedi,
         ISNULL((SELECT MAX(O.Orden_Id) FROM Orden_Local_Encabezado O WHERE O.Emp_Id = @Emp_Id AND O.Suc_Id = N.Sugerido_Cedi), 0)
             + ROW_NUMBER() OVER (PARTITION BY N.Sugerido_Cedi ORDER BY N.Prov_ID),
@@ -571,7 +571,7 @@ BEGIN
         (SELECT SUM(D.Cantidad * ISNULL(D.Costo, 0)) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0),
         0, 0, 0, 0, 0,
         (SELECT SUM(D.Cantidad * ISNULL(D.Costo, 0) * (1 - ISNULL(D.Descuento, 0) / 100)) FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0),
-        'GU', 0, @Ahora, @Usuario_Id, 'N', 1, N.Sugerido_Fecha_Entrada_Estimada, ISNULL(N.Sugerido_Descuento_Financiero, 0), ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0
+        'GU', 0, @Ahora, @Usuario_Id, 'N', 1, N.Sugerido_Fecha_Entrada_Estimada, ISNULL(N.Sugerido_Descuento_Financiero, 0), ISNULL(N.Sugerido_Dias_Descuento_Financiero, 0), 0, @Ahora, @Usuario_Id, '19000101', 0
     FROM Sugerido_Negociacion_Proveedor N
     WHERE N.Emp_ID = @Emp_Id AND N.Sugerido_ID = @Sugerido_Id AND N.Prov_distribuye = 1
       AND EXISTS (SELECT 1 FROM Sugerido_Detalle D WHERE D.Emp_ID = @Emp_Id AND D.Sugerido_ID = @Sugerido_Id AND D.Proveedor_ID = N.Prov_ID AND D.Cantidad > 0)

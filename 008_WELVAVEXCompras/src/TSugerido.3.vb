@@ -236,6 +236,7 @@ Partial Public Class TSugerido
                         Param.Empresa = Me._Cols.Emp_ID
                         Param.Sucursal = CInt(Reg("Suc_id"))
                         Param.Proveedor = Orden.Col.Prov_Id
+                        Param.Agencia = Orden.Col.Agencia_Id
                         Param.Id = CLng(Reg("Documento_id"))
                         If Not Orden.EnviarOrden(Param, Nothing) Then
                             vResult = False

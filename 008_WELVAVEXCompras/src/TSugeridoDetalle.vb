@@ -619,7 +619,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TConcat(New TField("A", "Suc_Nombre"), CaseProveedor, "Ubicación", "/"))
                         Qry.Selected(New TCount(New TField("Distinct B", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("B", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Por, New TField("B", "Cantidad")), "Costo"))
 
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
@@ -638,7 +638,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TConcat(New TField("A", "Suc_Nombre"), CaseProveedor, "Ubicación", "/"))
                         Qry.Selected(New TCount(New TField("Distinct B", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("B", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Por, New TField("B", "Cantidad")), "Costo"))
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Proveedor", "C", True)

@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.IO
 Imports WELVAVEX.AccesoTablas
 Imports Xunit
 Imports ServiciosWCF
@@ -78,5 +79,58 @@ Public Class ComprasSugeridoTests
         Assert.Equal(18.0, CDbl(Escalar("Select Detalle_Cantidad From Orden_Local_Detalle Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1 And Articulo_Id = @p2", Emp, vOrden, vArticulo)))
         Assert.Equal(7, CInt(Escalar("Select Prov_Id From Orden_Local_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Orden_Id = @p1", Emp, vOrden)))
         Assert.Equal("AP", vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId).Estado)
+    End Sub
+    ' The calculated suggestion's stats by branch: the branch's row sums the cost of its lines, 18 units at 5.
+    <Fact>
+    Public Sub Sugerido_EstadisticasPorSucursal_SumanElCostoDeSusLineas()
+        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim vArticulo As String = Nothing
+        Dim vSugeridoId = Sugerido_Generado(vLlave, vArticulo)
+        Dim vServicio As New WCFCompras()
+        Dim vSugerido = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
+        vSugerido.Usuario_Aplica = 1
+        Assert.Equal("", vServicio.Sugerido_Calcular(vLlave, vSugerido))
+        ' The branch the stats name (a company's first branch is number 1).
+        If CInt(Escalar("Select Count(*) From Sucursal Where Emp_Id = @p0 And Suc_Id = 1", Emp)) = 0 Then
+            Assert.Equal("ID:1", New WCFCatalogo().Sucursal_Insert(New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0), New TRegSucursal With {.Emp_Id = Emp, .Nombre = "Tienda 2261", .Fec_Apertura = Today}))
+        End If
+        Dim vDatos = vServicio.SugeridoDetalle_Estadisticas(vLlave, New TRegSugeridoDetalle With {.Emp_ID = Emp, .Sugerido_ID = vSugeridoId}, "2", False)
+        Dim vFila = Assert.Single(vDatos.Tables(0).Rows.Cast(Of DataRow))
+        Assert.Equal(CDbl(Escalar("Select Sum(Cantidad * Costo) From Sugerido_Detalle Where Emp_ID = @p0 And Sugerido_ID = @p1", Emp, vSugeridoId)), CDbl(vFila("Costo")))
+    End Sub
+
+    ' The applied suggestion's orders are mailed to the supplier's agency at the SMTP receiver.
+    <Fact>
+    Public Sub Sugerido_Aplicado_EnviaLaOrdenAlProveedor()
+        Dim vLlave = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0).Llave
+        Dim vArticulo As String = Nothing
+        Dim vSugeridoId = Sugerido_Generado(vLlave, vArticulo)
+        Dim vServicio As New WCFCompras()
+        Dim vSugerido = vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId)
+        vSugerido.Usuario_Aplica = 1
+        Assert.Equal("", vServicio.Sugerido_Calcular(vLlave, vSugerido))
+        ' The order goes to the branch's warehouse and the supplier's agency.
+        If CInt(Escalar("Select Count(*) From Bodega Where Emp_Id = @p0 And Suc_Id = 1", Emp)) = 0 Then
+            Assert.StartsWith("ID:", New WCFCatalogo().Bodega_Insert(vLlave, New TRegBodega With {.Emp_Id = Emp, .Suc_Id = 1, .Nombre = "Bodega 2261"}))
+        End If
+        Escalar("Delete From Proveedor Where Emp_Id = @p0 And Prov_Id = 7", Emp)
+        Escalar("Insert Into Proveedor (Emp_Id, Prov_Id, Prov_Nombre, Proveedor_Activo) Values (@p0, 7, 'Ferreteria', 1)", Emp)
+        Escalar("Delete From Proveedor_Agencia Where Emp_Id = @p0 And Prov_Id = 7", Emp)
+        Assert.StartsWith("ID:", New WCFCatalogoAux3().Sucursal_Proveedor_Insert(vLlave, New TRegProveedorAgencia With {.Emp_Id = Emp, .Prov_Id = 7, .Nombre = "Agencia 2261", .Email = "proveedor2261@example.com"}))
+        Assert.Equal("", vServicio.Sugerido_Aplicar(vLlave, vServicio.Sugerido_ListKey(vLlave, Emp, vSugeridoId), 0, 0, 0, New Date(2031, 1, 1), 0))
+
+        Dim vCarpeta = Path.Combine(Path.GetTempPath(), "smtp2261-" & Guid.NewGuid().ToString("N"))
+        Dim vServidor As New SmtpStandIn.SmtpReceiver(0, vCarpeta)
+        vServidor.Start()
+        Try
+            Escalar("Delete From Parametro_Generales Where Parametro_Nombre In ('MailServerAddress', 'MailPort', 'MailUsername')")
+            Escalar("Insert Into Parametro_Generales (Parametro_Nombre, Parametro_Valor) Values ('MailServerAddress', '127.0.0.1'), ('MailPort', @p0), ('MailUsername', 'compras2261@example.com')", vServidor.Port.ToString)
+            Assert.Equal("", vServicio.Sugerido_EnviarEmailProveedor(vLlave, "Entregar en la mañana", Emp, vSugeridoId, Nothing))
+            Dim vMensaje = File.ReadAllText(Assert.Single(Directory.GetFiles(vCarpeta, "*.eml")))
+            Assert.Contains("proveedor2261@example.com", vMensaje)
+            Assert.Contains("Subject: Orden de Compra Local", vMensaje)
+        Finally
+            vServidor.Stop()
+        End Try
     End Sub
 End Class
