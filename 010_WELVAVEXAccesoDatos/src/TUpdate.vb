@@ -22,6 +22,10 @@ Public Class TUpdate
     Overridable Sub SetValue(ByVal pCampo As String, ByVal Exp As TExpSimples)
         _SetValue.Add(New TInto(pCampo, Exp))
     End Sub
+    ' A plain value (SetValue("Col", rw("Col"))) goes in as the TValue it stands for; an expression held as Object as it is.
+    Overridable Sub SetValue(ByVal pCampo As String, ByVal pValue As Object)
+        SetValue(pCampo, If(TryCast(pValue, TExpSimples), New TValue(pValue)))
+    End Sub
 
     Public Overrides Sub Genere_Query()
         Dim Flag As Boolean = True

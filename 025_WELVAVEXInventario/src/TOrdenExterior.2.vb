@@ -280,10 +280,10 @@ Partial Public Class TOrdenExterior
             End If
 
             ' Both date bounds are inclusive. The creation date goes through TDateTOString with
-            ' the DD_MM_YYYY format before it is compared with the Date parameters, so changing
+            ' the YYYY_MM_DD format before it is compared with the Date parameters, so changing
             ' that format changes which rows fall inside the range.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.DD_MM_YYYY), WELVAVEX.AccesoDatos.OperadoresFiltros.opMayorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Inicial))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.DD_MM_YYYY), WELVAVEX.AccesoDatos.OperadoresFiltros.opMenorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Final))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYY_MM_DD), WELVAVEX.AccesoDatos.OperadoresFiltros.opMayorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Inicial))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYY_MM_DD), WELVAVEX.AccesoDatos.OperadoresFiltros.opMenorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Final))
 
 
             ' Same warehouse and supplier matching as the state list; orders without a matching

@@ -165,4 +165,69 @@ Public Class InventarioConteoColasTests
         Assert.Equal("", New WCFInventarioAux().Inv_Despacho_Tiempo_Insert(vLlave, vTiempo))
         Assert.Equal("IN", Escalar("Select Desp_Estado_Despacho From Inv_Despacho_Encabezado Where Emp_Id = @p0 And Pedido_Id = 2", vEmp))
     End Sub
+    ' A foreign order of branch 1's warehouse 1 to supplier 3, created today in the state given, with one line of the article.
+    Private Shared Sub Orden_Exterior(pEmp As Integer, pOrden As Integer, pEstado As String, pArticulo As String, pCantidad As Double)
+        Escalar("Insert Into Proveedor (Emp_Id, Prov_Id, Prov_Nombre, Proveedor_Activo) Values (@p0, @p1, 'Importadora', 1)", pEmp, pOrden)
+        Escalar("Insert Into Orden_Exterior_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Orden_Estado, Orden_Fecha_Crea, Orden_Costo_Neto) Values (@p0, 1, @p1, 1, @p1, @p2, @p3, 100)",
+                pEmp, pOrden, pEstado, Now)
+        Escalar("Insert Into Orden_Exterior_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Recibido) Values (@p0, 1, @p1, 1, @p2, @p3, 0)",
+                pEmp, pOrden, pArticulo, pCantidad)
+    End Sub
+
+    ' Foreign orders: the orders created between two dates are listed.
+    <Fact>
+    Public Sub OrdenExterior_ListadaPorFechas()
+        Dim vEmp = Empresa_Nueva()
+        Dim vLlave = Token()
+        Escalar("Insert Into Bodega (Emp_Id, Suc_Id, Bodega_Id, Bodega_Nombre) Values (@p0, 1, 1, 'Central')", vEmp)
+        Orden_Exterior(vEmp, 5, "GU", "E1", 1)
+        Dim vLista = New WCFInventario().Orden_Exterior_ListXFechas(vLlave, vEmp, 1, "TO", Today.AddDays(-1), Today)
+        Assert.Equal(5, CInt(Assert.Single(vLista.Tables(0).Rows.Cast(Of Data.DataRow))("Id")))
+    End Sub
+
+    ' Foreign receipts: a receipt of an applied order, saved through the site with the order's costing, is applied:
+    ' the warehouse's stock and the branch's cost take its 4 units at the costing's 20, the order counts them received
+    ' and its transit goes down by them.
+    <Fact>
+    Public Sub BoletaExterior_AplicadaMueveExistenciaCostoYTransito()
+        Dim vEmp = Empresa_Nueva()
+        Dim vLlave = Token()
+        Articulo(vLlave, vEmp, "E1", 0)
+        Orden_Exterior(vEmp, 5, "AP", "E1", 10)
+        Escalar("Insert Into Inv_Cola_Transito (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Cola_Fecha, Cola_Cantidad, Documento_Tipo, Documento_Id, Cola_Tipo) Values (@p0, 1, 1, 'E1', @p1, 10, 'EXT', 5, 'E')", vEmp, Now)
+        Escalar("Insert Into Calculo_Encabezado (Emp_Id, Suc_Id, Calculo_Id, Orden_Id, Calculo_Estado) Values (@p0, 1, 7, 5, 'AP')", vEmp)
+        Escalar("Insert Into Calculo_Detalle (Emp_Id, Suc_Id, Calculo_Id, Detalle_Id, Articulo_Id, Orden_Id, Detalle_Costo_Unitario) Values (@p0, 1, 7, 1, 'E1', 5, 20)", vEmp)
+
+        Dim vBoleta As New Data.DataSet
+        Dim vValores As New Dictionary(Of String, Object) From {
+            {"Emp_Id", vEmp}, {"Suc_Id", 1}, {"Bodega_Id", 1}, {"Boleta_Id", 0}, {"Calculo_Id", 7}, {"Usuario_Id", 1}, {"Usuario_Autoriza", 1}, {"Prov_Id", 5},
+            {"Boleta_Subtotal", 80.0}, {"Boleta_Descuento", 0.0}, {"Boleta_Impuesto", 0.0}, {"Boleta_Total", 80.0}, {"Boleta_Estado", "GU"},
+            {"Boleta_Fecha_Aplica", Today}, {"Boleta_Usuario_Aplica", 1}, {"Boleta_Fecha_Anula", Today}, {"Boleta_Usuario_Anula", 0}, {"Boleta_Subtotal_Dolar", 0.0}}
+        Dim vDetalle As New Dictionary(Of String, Object) From {{"Articulo_Id", "E1"}, {"Detalle_Fecha", Today}, {"Detalle_Transito", True}}
+        For Each vColumna In {"Detalle_Bulto", "Detalle_Cantidad", "Detalle_Cantidad_Calculo", "Detalle_Bonificacion", "Detalle_Costo_Bruto", "Detalle_Porc_Descuento",
+                              "Detalle_Descuento", "Detalle_Costo_Neto", "Detalle_Porc_Impuesto", "Detalle_Impuesto", "Detalle_SubTotal_Bruto", "Detalle_SubTotal_Neto",
+                              "Detalle_Total", "Detalle_Costo_Promedio_Inv", "Detalle_Ultimo_Costo_Inv", "Detalle_Costo_Neto_Dolar", "Detalle_Ultimo_Costo_Inv_Dolar",
+                              "Detalle_Tipo_Cambio", "Detalle_Factor_Unidades", "Detalle_Pedido_Esp"}
+            vDetalle.Add(vColumna, If(vColumna = "Detalle_Cantidad", 4.0, If(vColumna = "Detalle_Tipo_Cambio" OrElse vColumna = "Detalle_Factor_Unidades", 1.0, 0.0)))
+        Next
+        For Each vTabla In {vValores, vDetalle}
+            Dim vDatos As New Data.DataTable(If(vTabla Is vValores, "Encabezado", "Detalle"))
+            For Each vValor In vTabla
+                vDatos.Columns.Add(vValor.Key, vValor.Value.GetType())
+            Next
+            vDatos.Rows.Add(vTabla.Values.ToArray())
+            vBoleta.Tables.Add(vDatos)
+        Next
+        vBoleta.Tables.Add("DataMatrix")
+        Dim vServicio As New WCFInventario()
+        Dim vRespuesta = vServicio.Boleta_Exterior_Insert(vLlave, vBoleta)
+        Assert.StartsWith("ID:", vRespuesta)
+        vBoleta.Tables("Encabezado").Rows(0)("Boleta_Id") = CInt(vRespuesta.Substring(3))
+        Assert.Equal("", vServicio.Boleta_Exterior_Aplicar(vLlave, vBoleta, False, False))
+
+        Assert.Equal(4.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "E1").Existencia)
+        Assert.Equal(20.0, CDbl(Escalar("Select AxS_Costo_Actual From Articulo_x_Sucursal Where Emp_Id = @p0 And Suc_Id = 1 And Articulo_Id = 'E1'", vEmp)))
+        Assert.Equal(4.0, CDbl(Escalar("Select Detalle_Recibido From Orden_Exterior_Detalle Where Emp_Id = @p0 And Orden_Id = 5", vEmp)))
+        Assert.Equal(6.0, CDbl(Escalar("Select Sum(Cola_Cantidad) From Inv_Cola_Transito Where Emp_Id = @p0 And Documento_Id = 5", vEmp)))
+    End Sub
 End Class
