@@ -1445,7 +1445,7 @@ CREATE TABLE Inv_Cola_Picking_Impresor (
     PreFactura_id bigint NULL,
     Cliente_id bigint NULL,
     Cola_Estado int NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- Inv_Cola_Transito: first read at TOrdenExterior.8.vb.

@@ -5,7 +5,7 @@ Imports WELVAVEX.MENSAJES
 
 ''' <summary>
 ''' Logs, per company and branch, requested item quantities that could not be supplied. Records
-''' are only inserted and listed here.
+''' are inserted, listed, read, changed and removed here.
 ''' </summary>
 Public Class TDemanda
     Inherits WELVAVEX.AccesoTablas.TManagerTable
@@ -79,20 +79,65 @@ Public Class TDemanda
     End Function
 
     ''' <summary>
-    ''' Records cannot be modified, removed or looked up by key. These calls always report
-    ''' failure.
+    ''' Records are keyed by Demanda_Id alone.
     ''' </summary>
     Public Overrides Function Modify() As Boolean
-        Return False
+        Try
+            Dim sql As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
+            sql.Table = "Inv_Demanda"
+            sql.SetValue("Articulo_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Articulo_Id))
+            sql.SetValue("Demanda_Cantidad", New WELVAVEX.AccesoDatos.TValue(_Cols.Cantidad))
+            sql.SetValue("Demanda_Usuario", New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario))
+            sql.Where(New WELVAVEX.AccesoDatos.TField("Demanda_Id"), , New WELVAVEX.AccesoDatos.TValue(_Cols.Demanda_Id))
+            If sql.Execute Then Return True
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "Modify")
+            _MsgError = sql.MSG_Error
+            Return False
+        Catch ex As Exception
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Modify")
+            _MsgError = ex.Message
+            Return False
+        End Try
     End Function
 
     Public Overrides Function Remove() As Boolean
-        Return False
+        Try
+            Dim sql As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
+            sql.Table = "Inv_Demanda"
+            sql.Where(New WELVAVEX.AccesoDatos.TField("Demanda_Id"), , New WELVAVEX.AccesoDatos.TValue(_Cols.Demanda_Id))
+            If sql.Execute Then Return True
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "Remove")
+            _MsgError = sql.MSG_Error
+            Return False
+        Catch ex As Exception
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Remove")
+            _MsgError = ex.Message
+            Return False
+        End Try
     End Function
 
     Public Overrides Function ListKey() As Boolean
-        Return False
-
+        Try
+            Dim sql As New TQuery(_Transaccion.Conexion)
+            sql.Selected(New TField("A", "*"))
+            sql.From(New TFrom("Inv_Demanda", "A", True))
+            sql.Where(New TField("A", "Demanda_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Demanda_Id))
+            If Not sql.Open Then
+                Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "ListKey")
+                _MsgError = sql.MSG_Error
+                Return False
+            End If
+            MyBase._Eof = sql.RowCount <= 0
+            If MyBase._Eof Then Return False
+            Call Clear()
+            MyBase._Data.Tables.Add(sql.Data)
+            Record_Load()
+            Return True
+        Catch ex As Exception
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "ListKey")
+            _MsgError = ex.Message
+            Return False
+        End Try
     End Function
 
     Public Overrides Function List(Param As ParamFilter) As Boolean

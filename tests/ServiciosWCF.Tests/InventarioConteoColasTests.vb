@@ -114,9 +114,9 @@ Public Class InventarioConteoColasTests
         Assert.Equal(8L, CLng(Assert.Single(vLista.Tables(0).Rows.Cast(Of Data.DataRow))("Cliente_id")))
     End Sub
 
-    ' Demand: an unsupplied quantity the site records is listed with its number.
+    ' Demand: an unsupplied quantity the site records is listed with its number, read by it, changed and removed.
     <Fact>
-    Public Sub Demanda_ListadaConSuNumero()
+    Public Sub Demanda_ListadaLeidaCambiadaYBorrada()
         Dim vLlave = Token()
         Dim vEmp = Empresa_Nueva()
         Articulo(vLlave, vEmp, "D1", 0)
@@ -127,7 +127,13 @@ Public Class InventarioConteoColasTests
         Dim vServicio As New WCFInventarioAux()
         Assert.Equal("", vServicio.Inv_Demanda_Insert(vLlave, vEmp, 1, vDatos))
         Dim vFila = Assert.Single(vServicio.Inv_Demanda_List(vLlave, New ParamFilter With {.Empresa = vEmp, .Sucursal = 1}).Tables(0).Rows.Cast(Of Data.DataRow))
-        Assert.True(CLng(vFila("Id")) > 0)
+        Dim vDemanda = vServicio.Inv_Demanda_ListKey(vLlave, CLng(vFila("Id")))
+        Assert.Equal("D1 4", vDemanda.Articulo_Id & " " & vDemanda.Cantidad)
+        vDemanda.Cantidad = 6
+        Assert.Equal("", vServicio.Inv_Demanda_Update(vLlave, vDemanda))
+        Assert.Equal(6.0, vServicio.Inv_Demanda_ListKey(vLlave, vDemanda.Demanda_Id).Cantidad)
+        Assert.Equal("", vServicio.Inv_Demanda_Delete(vLlave, vDemanda.Demanda_Id))
+        Assert.Null(vServicio.Inv_Demanda_ListKey(vLlave, vDemanda.Demanda_Id))
     End Sub
 
     ' Deposits: the applied withdrawals of a foreign currency are listed without error.
