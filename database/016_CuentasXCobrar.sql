@@ -27,13 +27,13 @@ CREATE TABLE cxc_Recibos (
     FechaTransaccion datetime NULL,
     Caja_ID int NULL,
     Fecha_Actualizacion datetime NULL,
-    Tramite bigint NULL,
-    CuentaContable bigint NULL,
-    FechaCierre datetime NULL,
-    rec_adicional varchar(255) NULL,
-    Tramite_Cad bigint NULL,
-    CierrePV bigint NULL,
-    Enviado_BAAN bit NULL
+    Tramite bigint NULL DEFAULT 0,
+    CuentaContable bigint NULL DEFAULT 0,
+    FechaCierre datetime NULL DEFAULT '19000101',
+    rec_adicional varchar(255) NULL DEFAULT '',
+    Tramite_Cad bigint NULL DEFAULT 0,
+    CierrePV bigint NULL DEFAULT 0,
+    Enviado_BAAN bit NULL DEFAULT 0
 )
 GO
 CREATE TABLE cxc_Contadores (
@@ -61,9 +61,9 @@ CREATE TABLE CXC_Recibo (
     Recibo_Clase int NULL,
     Recibo_Estado varchar(255) NULL,
     Usuario_id int NULL,
-    Recibo_FP_Efectivo float NULL,
-    Recibo_FP_Tarjeta float NULL,
-    Recibo_FP_Cheque float NULL,
+    Recibo_FP_Efectivo float NULL DEFAULT 0,
+    Recibo_FP_Tarjeta float NULL DEFAULT 0,
+    Recibo_FP_Cheque float NULL DEFAULT 0,
     Recibo_FP_Monedero float NULL,
     Recibo_FP_NotaCredito float NULL,
     Recibo_FP_Cupon float NULL,
@@ -209,8 +209,8 @@ CREATE TABLE cxc_DetalleDocumentos (
 GO
 CREATE TABLE cxc_Clientes (
     Empresa int NULL,
-    ID int NULL,
-    Numero bigint NULL,
+    ID int IDENTITY(1,1) NOT NULL,
+    Numero varchar(255) NULL,
     Saldo_Acreedor float NULL,
     Fecha_UltPago datetime NULL,
     Fecha_UltMovi datetime NULL,
@@ -256,8 +256,8 @@ CREATE TABLE cxc_Clientes (
     InicioDiaPrimero int NULL,
     Vencidas bit NULL,
     Fecha_Actualizacion datetime NULL,
-    Dias_ProntoPago int NULL,
-    Cuenta_Mora bigint NULL
+    Dias_ProntoPago int NULL DEFAULT 0,
+    Cuenta_Mora bigint NULL DEFAULT 0
 )
 GO
 CREATE TABLE CxC_Facturas (
@@ -277,7 +277,7 @@ CREATE TABLE CxC_Facturas (
     subtotal float NULL,
     Cobro_capital bit NULL,
     Concepto varchar(255) NULL,
-    Tramite bigint NULL,
+    Tramite bigint NULL DEFAULT 0,
     State bigint NULL,
     Pendiente bit NULL,
     Vendedor bigint NULL,
@@ -292,13 +292,13 @@ CREATE TABLE CxC_Facturas (
     FechaTransaccion datetime NULL,
     Puede_Tramitar bit NULL,
     Fecha_Actualizacion datetime NULL,
-    FechaCierre datetime NULL,
-    DiaPrimero bit NULL,
-    FechaDiaPrimero datetime NULL,
-    plantilla bit NULL,
-    id_tipodoc bigint NULL,
-    Fecha_Tramitacion datetime NULL,
-    TramiteCad bigint NULL
+    FechaCierre datetime NULL DEFAULT '19000101',
+    DiaPrimero bit NULL DEFAULT 0,
+    FechaDiaPrimero datetime NULL DEFAULT '19000101',
+    plantilla bit NULL DEFAULT 0,
+    id_tipodoc bigint NULL DEFAULT 0,
+    Fecha_Tramitacion datetime NULL DEFAULT '19000101',
+    TramiteCad bigint NULL DEFAULT 0
 )
 GO
 CREATE TABLE cxc_DetalleFactCuentas (

@@ -336,7 +336,7 @@ CREATE TABLE Caja_Cierre (
     Rol_Id int NULL,
     Vendedor_Id int NULL,
     Programa_Id int NULL,
-    Cierre_Recibo_CxC float NULL,
+    Cierre_Recibo_CxC float NULL DEFAULT 0,
     TipoDoc_id int NULL,
     SubDoc_id int NULL,
     Factura_Articulos float NULL,

@@ -10,7 +10,7 @@ CREATE TABLE Catalogo (
     Nivel bigint NULL,
     Estado bigint NULL,
     Fecha_Actualizacion datetime NULL,
-    id int NULL,
+    id int IDENTITY(1,1) NOT NULL,
     CuentaSAP varchar(255) NULL
 )
 GO

@@ -215,6 +215,9 @@ ByVal pDatos As TRegRecibo) As String
             If ValidarConexion(pConexion) Then
 
                 Dim x As New CuentasXCobrar.TCXCRecibo(_Transaccion_FAS.Conexion, _Transaccion_FAS)
+                x.Col.Empresa = pParam.Empresa
+                x.Col.Tipo = pParam.TipoDoc
+                x.Col.Numero = pParam.Id_String
                 If x.List(pParam) Then
                     _Ds = x.Data
                 Else
@@ -1603,6 +1606,9 @@ ByVal pEmpresa As Int64, ByVal pTipo As Int64, ByVal pNumero As String) As TRegC
             If ValidarConexion(pConexion) Then
 
                 Dim x As New CuentasXCobrar.TCXCFacturas(_Transaccion.Conexion)
+                x.Col.Empresa = pParam.Empresa
+                x.Col.Tipo = pParam.TipoDoc
+                x.Col.Numero = pParam.Id_String
                 If x.List(pParam) Then
                     _Ds = x.Data
                 Else
@@ -1797,6 +1803,9 @@ ByVal pEmpresa As Int64, ByVal pTipo As Int64, ByVal pNumero As String) As TRegC
             If ValidarConexion(pConexion) Then
 
                 Dim x As New CuentasXCobrar.TCXCNotas(_Transaccion.Conexion)
+                x.Col.Empresa = pParam.Empresa
+                x.Col.Tipo = pParam.TipoDoc
+                x.Col.Numero = pParam.Id_String
                 If x.List(pParam) Then
                     _Ds = x.Data
                 Else

@@ -63,8 +63,8 @@ Partial Public Class TCXCRecibo
             _Cols.Numero = SiguienteReciboID(_Cols.Empresa)
 
             ' Insert does not write Tramite, CuentaContable, FechaCierre, rec_adicional,
-            ' Tramite_Cad, CierrePV or Enviado_BAAN. Those columns get their values only through
-            ' Modify.
+            ' Tramite_Cad, CierrePV or Enviado_BAAN. Those columns keep their table defaults until
+            ' Modify writes them.
             Dim consulta = New TInsert(_Transaccion_FAS.Conexion)
 
             consulta.Table = "cxc_Recibos"
