@@ -71,6 +71,8 @@ Public Class CxCDocumentosTests
             Assert.Equal("", vConta.CatalogoConta_Insert(Token(), New TRegCatalogoConta With {.Empresa = 159, .Cuenta = vCuenta, .Nombre = "Cuenta " & vCuenta, .Padres = "", .Nivel = 1, .Estado = 1, .Actualizacion = Today}))
         Next
         Dim vIds = vConta.CatalogoConta_List(Token(), New ParamFilter()).Tables(0).Select("Empresa = 159", "Cuenta").Select(Function(f) CLng(f("ID"))).ToArray()
+        ' 014 (TCatalogo.Guardar) and other tests write account ids by hand: their rows that share these ids go.
+        Escalar("Delete From Catalogo Where Empresa <> 159 And id In (@p0, @p1)", vIds(0), vIds(1))
         Assert.Equal({"Cuenta 1101", "Cuenta 2101"}, vIds.Select(Function(i) vConta.CatalogoConta_ListKey(Token(), i).Nombre).ToArray())
 
         Dim vCuenta2 = vConta.CatalogoConta_ListKey(Token(), vIds(1))
