@@ -39,7 +39,7 @@ Partial Public Class TCXCRecibo
                         ' for the next row without carrying over values.
                         SaveDoc.Clear()
                         '//Actualizamos el saldo de la factura
-                        If SaldoEsCorrecto(row_Detalle!TipoDoc, row_Detalle!Numero, Math.Round(CDbl(row_Detalle!Saldo), 2)) Then
+                        If SaldoEsCorrecto(row_Detalle!TipoDoc, row_Detalle!Numero, Math.Round(CDbl(row_Detalle!Saldo), 2), row_Detalle!Tipo) Then
                             ' The detail row is already inserted at this point. A balance that
                             ' differs from the row's Saldo (rounded to 2 decimals) ends the whole
                             ' posting with the concurrency message. By default the applied amount

@@ -181,7 +181,7 @@ Partial Public Class TCXCRecibo
                         ' Optimistic check: the balance the screen loaded must still match the
                         ' database before it is lowered. The detail row inserted above stays on
                         ' the transaction when this returns False.
-                        If SaldoEsCorrecto(row.Item("TipoDoc"), row.Item("Numero"), row.Item("Saldo")) Then
+                        If SaldoEsCorrecto(row.Item("TipoDoc"), row.Item("Numero"), row.Item("Saldo"), row.Item("Tipo")) Then
 
                             montoAbono = row.Item("Abono")
                             ' A new balance under 1 (for example 0.40) counts as settled, and the
@@ -206,7 +206,7 @@ Partial Public Class TCXCRecibo
                             End If
 
                             ' The table updated is chosen by the row's Tipo (1 means
-                            ' cxc_Facturas), while SaldoEsCorrecto chooses by TipoDoc.
+                            ' cxc_Facturas), as SaldoEsCorrecto's.
                             If CType(row.Item("Tipo"), Integer) = 1 Then
 
                                 If actualizaFactura(montoAbono, row.Item("TipoDoc"), estadoNotaFactura, row.Item("Numero")) = False Then
@@ -339,11 +339,11 @@ Partial Public Class TCXCRecibo
         End Try
     End Function
 
-    Private Function SaldoEsCorrecto(pTipo As Integer, pNumero As String, pSaldo As Double) As Boolean
+    Private Function SaldoEsCorrecto(pTipo As Integer, pNumero As String, pSaldo As Double, pOrigen As Integer) As Boolean
         Try
             Dim qry As New TQuery(_Transaccion_FAS.Conexion)
 
-            If pTipo = 4 Then
+            If pOrigen <> 1 Then
                 qry.Selected(New TField("A", "Saldo"))
                 qry.Selected(New TField("A", "Tipo"))
                 qry.Selected(New TField("A", "Numero"))

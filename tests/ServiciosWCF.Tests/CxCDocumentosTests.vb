@@ -125,8 +125,9 @@ Public Class CxCDocumentosTests
         Assert.Equal("Devolucion", CStr(vServicio.CxC_Notas_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 3, .Id_String = "N159-1"}).Tables(0).Rows.Cast(Of DataRow).Single()("Concepto")))
     End Sub
 
-    ' Receipts (Sage) paid in cash and by cheque under an open till closing: each is read by its key
-    ' and listed by it, its payment totals are kept by method, and the closing totals them all.
+    ' Receipts (Sage) paid in cash and by cheque under an open till closing pay an invoice: each is read
+    ' by its key and listed by it, its payment totals are kept by method, the closing totals them all and
+    ' the invoice's balance drops by both.
     <Fact>
     Public Sub Recibos_SeLeenSeListanYTotalizanSusPagosYLosDelCierre()
         Limpiar()
@@ -137,6 +138,11 @@ Public Class CxCDocumentosTests
             .Operacion_id = 7, .Fecha_Apertura = New Date(2026, 1, 5, 8, 0, 0), .Fecha_Cierre = New Date(2026, 1, 5, 8, 0, 0), .Estado = "OPEN", .Articulos = vArticulos}))
 
         Dim vServicio As New WCFCuentasXCobrar()
+        Assert.Equal("1590000001", vServicio.cxc_Clientes_Insert(Token(), New TRegCliente With {.Cadena_Id = 159, .Nombre = "Ferreteria Sur", .Plazo = 30}))
+        Assert.Equal("", New WCFContabilidad().CatalogoConta_Insert(Token(), New TRegCatalogoConta With {.Empresa = 159, .Cuenta = "1101", .Nombre = "Clientes", .Padres = "", .Nivel = 1, .Estado = 1, .Actualizacion = Today}))
+        Assert.Equal("", vServicio.CxC_Facturas_Insertar_Factura(Token(), New TRegCxCFacturas With {.Empresa = 159, .Tipo = 4, .Numero = "F159-1", .Cliente = 1590000001,
+            .Fecha = New Date(2026, 1, 5), .Vencimiento = New Date(2026, 1, 5), .Monto = 1000, .Saldo = 1000, .Estado = 1, .Moneda = 1, .Concepto = "Factura",
+            .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5)}, Cuentas("1101", 1000)))
         Dim vNumeros As New List(Of String)
         ConInterfaz(TTipoInterfaz.Sage,
             Sub()
@@ -152,6 +158,8 @@ Public Class CxCDocumentosTests
                     For Each vColumna In {"Tipo", "TipoDoc", "Numero", "ID", "Fecha", "Moneda", "Saldo", "Saldo_nuevo", "Mora", "Mora_nuevo", "Abono", "Tramite"}
                         vDetalle.Columns.Add(vColumna, GetType(Object))
                     Next
+                    Dim vSaldo = 1000.0 - 80.0 * vNumeros.Count
+                    vDetalle.Rows.Add(1, 4, "F159-1", 0, New Date(2026, 1, 5), 1, vSaldo, vSaldo - vMontos.Sum(), 0, 0, vMontos.Sum(), 0)
                     Dim vRecibo As New TRegRecibo With {.Empresa = 159, .Emp_Id = 159, .Tipo = 6, .Cliente = 1590000001, .Cobrador = 1, .Sucursal = 1, .Caja_ID = 2, .Cierre_Id = 9, .Operacion_Id = 7,
                         .Fecha = New Date(2026, 1, 5), .aplicacion = New Date(2026, 1, 5), .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5),
                         .Monto = vMontos.Sum(), .Saldo = vMontos.Sum(), .Concepto = "Abono", .Moneda = 1}
@@ -168,5 +176,6 @@ Public Class CxCDocumentosTests
         Assert.Equal("50|0|30;20|0|0", String.Join(";", vNumeros.Select(Function(n) CStr(Escalar(
             "Select Cast(Recibo_FP_Efectivo As varchar(10)) + '|' + Cast(Recibo_FP_Tarjeta As varchar(10)) + '|' + Cast(Recibo_FP_Cheque As varchar(10)) From CXC_Recibo Where Emp_Id = 159 And Recibo_Id = @p0", CLng(n))))))
         Assert.Equal(100.0, CDbl(Escalar("Select Cierre_Recibo_CxC From Caja_Cierre Where Emp_Id = 159 And Cierre_Id = 9")))
+        Assert.Equal(900.0, vServicio.CxC_Facturas_ListKey(Token(), 159, 4, "F159-1").Saldo)
     End Sub
 End Class
