@@ -137,6 +137,8 @@ CREATE FUNCTION string_split(text, text) RETURNS TABLE (value citext) LANGUAGE s
 -- a text column equal to a number (a list of codes written unquoted): SQL Server converts; bigint LIKE as integer LIKE
 CREATE FUNCTION sql_citext_eq_int(citext, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text = $2::text';
 CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = integer, FUNCTION = sql_citext_eq_int);
+CREATE FUNCTION sql_citext_eq_bigint(citext, bigint) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text = $2::text';
+CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = bigint, FUNCTION = sql_citext_eq_bigint);
 CREATE FUNCTION sql_bigint_like(bigint, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
 CREATE OPERATOR ~~ (LEFTARG = bigint, RIGHTARG = text, FUNCTION = sql_bigint_like);
 -- STUFF(text, start, length, replacement)
