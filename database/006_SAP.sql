@@ -176,7 +176,7 @@ CREATE TABLE SAP_Documento_x_Cliente (
     DxC_PoseeNC varchar(255) NULL,
     DxC_Tramite int NULL,
     DxC_Moneda int NULL,
-    Cliente_id int NULL,
+    Cliente_id varchar(255) NULL,
     Cadena_Id int NULL,
     DxC_Abono float NULL
 )

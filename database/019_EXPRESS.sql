@@ -52,9 +52,9 @@ CREATE TABLE Exp_Parametros (
     ParUrl_Localizacion_Cliente varchar(255) NULL,
     ParEmail_Alias varchar(100) NULL,
     Parametro_Fec_Actualizacion datetime NULL,
-    Espera_x_repartidor datetime NULL,
-    ParRepartidorActivaTracking bit NULL,
-    ParGoogle_Maps_Key varchar(255) NULL,
+    Espera_x_repartidor datetime NOT NULL DEFAULT '19000101',
+    ParRepartidorActivaTracking bit NOT NULL DEFAULT 0,
+    ParGoogle_Maps_Key varchar(255) NOT NULL DEFAULT '',
     PRIMARY KEY (Emp_id, CC_Id)
 )
 GO

@@ -46,6 +46,7 @@ CREATE TABLE Mov_Inventario_Encabezado (
     Mov_Estado_Interfaz varchar(2) NULL,
     Orden_Id bigint NOT NULL DEFAULT 0,
     Mov_Calc_Costo_Promedio bit NULL,
+    Transporte_Id int NULL,
     PRIMARY KEY (Emp_Id, Suc_Id, Bodega_Id, Mov_Id)
 )
 GO
@@ -2077,8 +2078,8 @@ CREATE TABLE Mov_Inventario_Detalle (
     Detalle_Costo_Unitario float NULL,
     Detalle_Precio_Unitario money NULL,
     Detalle_SubTotal money NULL,
-    Detalle_Costo_Unitario_Ant int NULL,
-    Detalle_Costo_Bruto_Anterior int NULL,
+    Detalle_Costo_Unitario_Ant float NULL,
+    Detalle_Costo_Bruto_Anterior money NULL,
     Detalle_Estado varchar(200) NULL,
     Detalle_Costo_Unitario_Dolar money NULL,
     Detalle_Costo_Unitario_Ant_Dolar int NULL,

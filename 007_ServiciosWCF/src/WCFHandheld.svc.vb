@@ -247,7 +247,7 @@ Public Class WCFHandheld
         If Not IsNothing(vDs) Then
             If vDs.Tables.Count > 0 AndAlso vDs.Tables(0).Rows.Count > 0 Then
                 For Each vRow As DataRow In vDs.Tables(0).Rows
-                    vDatos &= vRow("Guia").ToString & "|" & Format(CDate(vRow("Fecha")), "yyyyMMdd HHmm") & "|" & vRow("Estado") & Separador2
+                    vDatos &= vRow("Guia").ToString & "|" & Format(Date.ParseExact(vRow("Fecha"), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "yyyyMMdd HHmm") & "|" & vRow("Estado") & Separador2
                 Next
             End If
         End If
@@ -408,7 +408,7 @@ Public Class WCFHandheld
         Dim vDs As System.Data.DataSet
         Dim vRes As String = ""
         Dim vTicket As String = ""
-        Dim vEmpresa, vCedi, vBodegaCedi, vSucursal, vPedido As Integer
+        Dim vEmpresa, vCedi, vBodegaCedi, vSucursal, vPedido, vSubPedido As Integer
 
         vTicket = pCadena.Split("|")(0)
         vEmpresa = pCadena.Split("|")(1)
@@ -416,8 +416,9 @@ Public Class WCFHandheld
         vBodegaCedi = pCadena.Split("|")(3)
         vSucursal = pCadena.Split("|")(4)
         vPedido = pCadena.Split("|")(5)
+        vSubPedido = pCadena.Split("|")(6)
 
-        vDs = vTInventario.Despacho_ListKey_Auditoria_HandHeld(vTicket, vEmpresa, vCedi, vBodegaCedi, vSucursal, vPedido)
+        vDs = vTInventario.Despacho_ListKey_Auditoria_HandHeld(vTicket, vEmpresa, vCedi, vSucursal, vPedido, vSubPedido)
         For Each vDr As DataRow In vDs.Tables(1).Rows
             vRes &= vDr("ID") & Separador1 _
                 & vDr("Nombre").ToString & Separador1 _

@@ -190,6 +190,7 @@ namespace WELVAVEX.ControlBusiness
             {
                 TDescripciones vDescrip = new TDescripciones(_Transaccion.Conexion);
 
+                vDescrip.Col.Report_ID = pParam.Id;
                 if (vDescrip.List(pParam)) { vDataSet = vDescrip.Data; } else { vDataSet = GenereDSError(vDescrip.MsgError); }
 
 

@@ -448,6 +448,9 @@ Partial Public Class TExpress
         Try
             If ValidarConexion(pConexion) Then
                 trans = New TCallCenter_X_ZonaEntrega(_Transaccion.Conexion)
+                trans.Col.Emp_id = pParam.Empresa
+                trans.Col.CC_id = pParam.CallCenter_Id
+                trans.Col.Zona_id = pParam.Exp_Zona
                 If trans.List(pParam) Then
                     resultado = trans.Data
                 Else

@@ -510,6 +510,7 @@ Public Class TReport
         Try
             If ValidarConexion(pConexion) Then
                 Dim MyData As New WELVAVEX.Reportes.TDescripciones(Me._Transaccion.Conexion)
+                MyData.Col.Report_ID = pParam.Id
                 If MyData.List(pParam) Then
                     dsReturn = MyData.Data
                 Else

@@ -246,6 +246,11 @@ Partial Public Class TMovimiento
                     Catch ex As Exception
 
                     End Try
+                    Try
+                        If Not IsDBNull(.Item("Transporte_Id")) Then SqlInst.Into("Transporte_Id", New TValue(.Item("Transporte_Id")))
+                    Catch ex As Exception
+
+                    End Try
                     If SqlInst.Execute Then
                         _MsgError = ""
                         Return True

@@ -328,6 +328,7 @@ Partial Public Class TMovimiento
 			dtDato.Selected(New TField("A", "Mov_Usuario_Recibe"))
 			dtDato.Selected(New TField("A", "Orden_Id"))
 			dtDato.Selected(New TField("A", "Mov_Estado_Interfaz"))
+			dtDato.Selected(New TField("A", "Transporte_Id"))
 
 			dtDato.From(New TFrom("Mov_Inventario_Encabezado", "A", True))
 			dtDato.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
