@@ -175,7 +175,7 @@ CREATE TABLE SAP_Documento_x_Cliente (
     DxC_Concepto varchar(255) NULL,
     DxC_PoseeNC varchar(255) NULL,
     DxC_Tramite int NULL,
-    DxC_Moneda int NULL,
+    DxC_Moneda varchar(255) NULL,
     Cliente_id varchar(255) NULL,
     Cadena_Id int NULL,
     DxC_Abono float NULL

@@ -2082,7 +2082,7 @@ CREATE TABLE Mov_Inventario_Detalle (
     Detalle_Costo_Bruto_Anterior money NULL,
     Detalle_Estado varchar(200) NULL,
     Detalle_Costo_Unitario_Dolar money NULL,
-    Detalle_Costo_Unitario_Ant_Dolar int NULL,
+    Detalle_Costo_Unitario_Ant_Dolar money NULL,
     Detalle_Tipo_Cambio money NULL,
     Detalle_Cantidad_Recibida money NULL,
     Detalle_Desc_Porc_Venta money NULL,
