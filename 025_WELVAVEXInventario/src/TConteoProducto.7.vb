@@ -28,10 +28,10 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
                 .Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-                ' Only lines whose counted stock differs from final stock produce adjustment
-                ' lines. Every later query repeats this same filter so the header, details and
-                ' lots cover the same rows.
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Final"))
+                ' Only lines whose counted stock exceeds final stock produce inbound adjustment
+                ' lines; the shortages go to the outbound movement. Every later query repeats this
+                ' same filter so the header, details and lots cover the same rows.
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Mayor, New TField("A", "Detalle_Existencia_Final"))
                 If Not .Open Then
                     Throw New Exception(.MSG_Error)
                 Else
@@ -46,8 +46,7 @@ Partial Public Class TConteoProducto
             ' have to share it.
             pMov_Id_Entrada = CInt(GetNext_IdentityMov())
 
-            ' Counted minus final stock, so a surplus is positive and a shortage is negative:
-            ' counted 8 against final 10 gives -2.
+            ' Counted minus final stock, a surplus: counted 12 against final 10 gives 2.
             Dim Ls_Campo_Cantidades As New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"),
                 "Detalle_Cantidad")
 
@@ -84,7 +83,7 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
                 .Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Final"))
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Mayor, New TField("A", "Detalle_Existencia_Final"))
             End With
 
             ' This is an insert-select from the totals query, which writes a single header row for
@@ -202,7 +201,7 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
                 .Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Final"))
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Mayor, New TField("A", "Detalle_Existencia_Final"))
             End With
 
             Dim Ls_Insertar_Movimiento_Detalle As New TInsert(_Transaccion.Conexion)

@@ -6,8 +6,8 @@ Partial Public Class TConteoProducto
     Inherits TManagerTable
 
     ''' <summary>
-    ''' Posts one outgoing adjustment movement for every count line whose counted quantity differs
-    ''' from final stock. It returns True without writing anything when no line differs, leaving
+    ''' Posts one outgoing adjustment movement for every count line whose counted quantity is under
+    ''' final stock. It returns True without writing anything when no line differs, leaving
     ''' pMov_Id_Salida unchanged. On any failure it returns False with _MsgError set.
     ''' </summary>
     Private Function Aplicar_Insertar_Movimiento_Salida(ByRef pMov_Id_Salida As Integer, pMovimiento_Salida As Integer,
@@ -22,7 +22,7 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), Nothing, New TValue(_Cols.bodega_Id))
                 .Where(New TField("A", "Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Final"))
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Menor, New TField("A", "Detalle_Existencia_Final"))
             End With
             ' With no differing lines there is nothing to post, so no movement id is allocated.
             If xCan.Open Then
@@ -68,7 +68,7 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), Nothing, New TValue(_Cols.bodega_Id))
                 .Where(New TField("A", "Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Final"))
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Menor, New TField("A", "Detalle_Existencia_Final"))
             End With
 
             Dim xInsertE As New TInsert(_Transaccion.Conexion)
@@ -169,7 +169,7 @@ Partial Public Class TConteoProducto
                 .Where(New TField("A", "Bodega_id"), Nothing, New TValue(_Cols.bodega_Id))
                 .Where(New TField("A", "Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
                 .Where(New TField("A", "Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Final"))
+                .Where(New TField("A", "Detalle_Existencia_Conteo"), OperadoresFiltros.Menor, New TField("A", "Detalle_Existencia_Final"))
             End With
 
             Dim xInsertDet As New TInsert(_Transaccion.Conexion)

@@ -27,7 +27,7 @@ Public Class ConteoAplicarTests
     End Sub
 
     ' A count of two articles, one counted over its stock and one under it: the apply makes an outbound
-    ' and an inbound movement, and the stock moves the way of the count.
+    ' and an inbound movement, and the stock becomes the count.
     <Fact>
     Public Sub Aplicar_AjustaLaExistenciaConEntradaYSalida()
         Dim vEmpresa = 6400 + New Random().Next(0, 100)
@@ -62,7 +62,7 @@ Public Class ConteoAplicarTests
         Assert.Equal("OK=Se aplicó correctamente el Conteo por Toma Física y se generó ajuste por: " & vbCr & "Salida de Inventario número 2" & vbCr &
                      ", Entrada de Inventario número 1", vServicio.ConteoProductos_Aplicar(vLlave, vRegistro))
         Assert.False(vServicio.ConteoProductos_Existe_Sin_Aplicar(vLlave, vEmpresa, 1, 2, 0, 1))
-        Assert.True(vServicio.Articulo_ListKey(vLlave, vEmpresa, 1, 2, "A1").Existencia > 10)
-        Assert.True(vServicio.Articulo_ListKey(vLlave, vEmpresa, 1, 2, "A2").Existencia < 10)
+        Assert.Equal(12.0, vServicio.Articulo_ListKey(vLlave, vEmpresa, 1, 2, "A1").Existencia)
+        Assert.Equal(7.0, vServicio.Articulo_ListKey(vLlave, vEmpresa, 1, 2, "A2").Existencia)
     End Sub
 End Class
