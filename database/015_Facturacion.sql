@@ -152,7 +152,7 @@ CREATE TABLE Factura_Detalle_Pendiente_Entrega (
     Articulo_Id varchar(50) NULL,
     Detalle_Cantidad float NULL,
     Detalle_Entregado float NULL,
-    Detalle_Domicilio bit NULL,
+    Detalle_Domicilio float NULL,
     Bodega_Id int NULL,
     Centro_Id bigint NULL,
     Detalle_Auditada int NULL,
@@ -170,7 +170,7 @@ CREATE TABLE Apartado_Encabezado (
     Resolucion_Fec_Vencimiento datetime NULL,
     Marca_Comercial_Id int NULL,
     Consecutivo bigint NULL,
-    Factura_Redondeo float NULL,
+    Factura_Redondeo float NOT NULL DEFAULT 0,
     Factura_FP_Apartado float NULL,
     Factura_Apartado_Id int NULL,
     Factura_Cambio_Efectivo float NULL,
@@ -236,7 +236,7 @@ CREATE TABLE Apartado_Encabezado (
     Identificacion_Id varchar(50) NULL,
     Identificacion_Nombre varchar(255) NULL,
     Identificacion_Direccion varchar(max) NULL,
-    Factura_Estado int NULL,
+    Factura_Estado varchar(10) NULL,
     Apartado_Id bigint NULL,
     PRIMARY KEY (Emp_Id, TipoDoc_id, Suc_Id, Caja_Id, Factura_Id)
 )

@@ -1,7 +1,7 @@
 -- Local log of top-up services sold at the till (020 TFactura.38.vb Insertar_Bitacora_Local_Recarga /
 -- Obtiene_Estado_Bitacora_Local_Linea, TFactura.41.vb Obtiene_Transacciones_ServicioExterno).
 CREATE TABLE Autorizador_Servicio_Bitacora_Local (
-    Bitacora_Id bigint NULL,
+    Bitacora_Id bigint IDENTITY(1,1) NOT NULL,
     Emp_Id int NULL,
     TipoDoc_Id int NULL,
     Suc_Id int NULL,

@@ -160,6 +160,17 @@ CREATE TABLE Recibo (
     PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id, Recibo_Id)
 )
 GO
+-- Recibo_Aplicar: each receipt is an instalment of its layaway (Suc_Documento, Caja_Documento, Documento_Id): it
+-- lowers the layaway's balance by its total.
+CREATE TRIGGER dbo.Recibo_Aplicar ON Recibo AFTER INSERT AS
+BEGIN
+    SET NOCOUNT ON;
+    UPDATE Apartado SET Apdo_Saldo = Apdo_Saldo - (SELECT SUM(I.Recibo_Total) FROM inserted I WHERE I.Emp_Id = Apartado.Emp_Id AND I.Suc_Documento = Apartado.Suc_Id
+                                                   AND I.Caja_Documento = Apartado.Caja_Id AND I.Documento_Id = Apartado.Factura_Id)
+    WHERE TipoDoc_id = 2 AND EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Apartado.Emp_Id AND I.Suc_Documento = Apartado.Suc_Id
+                                     AND I.Caja_Documento = Apartado.Caja_Id AND I.Documento_Id = Apartado.Factura_Id)
+END
+GO
 -- The branch points at its open business day (020 TOperacionSucursal.ActualizarSucursal).
 ALTER TABLE Sucursal ADD Operacion_id int NULL
 GO

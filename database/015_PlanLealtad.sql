@@ -107,7 +107,7 @@ CREATE TABLE Monedero_Tarjetas (
 )
 GO
 CREATE TABLE Monedero_Tarjetas_Mov (
-    Consecutivo bigint NOT NULL PRIMARY KEY,
+    Consecutivo bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Emp_Id int NOT NULL,
     Monedero_Id int NULL,
     MonederoTarj_Id varchar(30) NOT NULL,

@@ -2250,7 +2250,7 @@ CREATE TABLE PV_Preventa_Detalle_Pendiente_Entrega (
     Articulo_id varchar(255) NULL,
     Detalle_Cantidad decimal(18,4) NULL,
     Detalle_Entregado int NULL,
-    Detalle_Domicilio bit NULL
+    Detalle_Domicilio decimal(18,4) NULL
 )
 GO
 
@@ -2397,7 +2397,7 @@ CREATE TABLE Recibo_Forma_Pago (
     Tipo_Id int NULL,
     Pago_Id int NULL,
     Pago_Fecha datetime NULL,
-    Pago_Numero int NULL,
+    Pago_Numero varchar(50) NULL,
     Pago_Descripcion varchar(255) NULL,
     Pago_Aprovacion varchar(255) NULL,
     Moneda_Id int NULL,
@@ -2469,7 +2469,7 @@ CREATE TABLE Regalia_Encabezado (
     Regalia_Total float NULL,
     Regalia_Nota_Pie varchar(255) NULL,
     Regalia_Nota_Encabezado varchar(255) NULL,
-    Identificacion_Id int NULL,
+    Identificacion_Id varchar(50) NULL,
     Identificacion_Nombre varchar(255) NULL,
     Regalia_Origen varchar(255) NULL
 )

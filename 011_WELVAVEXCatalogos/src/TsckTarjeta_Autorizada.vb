@@ -265,9 +265,8 @@ Public Class TsckTarjeta_Autorizada
                 ' Only vouchers with a matching autorizador_x_caja row for the same register and
                 ' operation are listed.
                 .Where(New TField("A", "Operacion_Id"), , New TField("C", "Tarjeta_Operacion_Id"))
-                ' The inner quotes make the set hold AP, PR and RE, so vouchers in any other state
-                ' are not listed.
-                .Where(New TField("A", "Estado"), OperadoresFiltros.Entre, New TConjuntoString("AP','PR','RE"))
+                ' The set holds AP, PR and RE, so vouchers in any other state are not listed.
+                .Where(New TField("A", "Estado"), OperadoresFiltros.Entre, New TConjunto("'AP','PR','RE'"))
                 ' Both date bounds apply only when pFechaDesde is given. They are compared as text
                 ' in FechaSQL format, so the parameters must use that format.
                 If pFechaDesde <> String.Empty Then

@@ -3076,17 +3076,9 @@ Public Class TFacturacion
                 Dim mMoned As WELVAVEX.Catalogos.TMonederoTarjeta = New WELVAVEX.Catalogos.TMonederoTarjeta(_Transaccion.Conexion)
                 mMoned.Col.Emp_id = pEmp_Id
                 mMoned.Col.MonederoTarj_id = pMonederoTarj_Id
-                If mMoned.Obtiene_MontoAcumulado_24Horas Then
-
-                    ' A successful query with no rows is replaced by GenereDSMonedero for this
-                    ' card instead of an empty table. A False from the query returns Nothing.
-                    If mMoned.Data.Tables(0).Rows.Count > 0 Then
-                        mDs = mMoned.Data
-                    Else
-                        mDs = GenereDSMonedero(pMonederoTarj_Id)
-                    End If
-
-                End If
+                ' The card's amount of the last 24 hours, in GenereDSMonedero's Acumulado.
+                mDs = GenereDSMonedero(pMonederoTarj_Id)
+                mDs.Tables(0).Rows(0)("Acumulado") = mMoned.Obtiene_MontoAcumulado_24Horas
                 mMoned = Nothing
             End If
         Catch ex As Exception

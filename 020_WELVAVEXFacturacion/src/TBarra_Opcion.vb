@@ -82,7 +82,7 @@ Public Class TBarra_Opcion
             sql.SetValue("ToolTip", New TValue(_Cols.ToolTip))
 
             sql.SetValue("BO_Fec_Actualizacion", New TValue(Now))
-
+            sql.Where(New TField("Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Nombre))
 
             If sql.Execute Then
                 Modify = True
@@ -103,6 +103,7 @@ Public Class TBarra_Opcion
         Try
             Dim sql As New TDelete(_Transaccion.Conexion)
             sql.Table = "PV_Barra_Opcion"
+            sql.Where(New TField("Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Nombre))
             If sql.Execute Then
                 Remove = True
             Else
@@ -130,6 +131,7 @@ Public Class TBarra_Opcion
             sql.Selected(New TField("A", "Enabled"))
 
             sql.From(New TFrom("PV_Barra_Opcion", "A", True))
+            sql.Where(New TField("A", "Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Nombre))
 
             If sql.Open Then
                 ' Unlike List, an empty result returns False and resets Col. Record_Load reads row

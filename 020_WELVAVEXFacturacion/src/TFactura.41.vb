@@ -75,10 +75,10 @@ Partial Public Class TFactura
                 .AddWhen(New TValue("99"), New TValue("Pendiente de Confirmación"))
             End With
 
-            ' Transaccion is "AP" when the integer-cast Factura_Devolucion id is null and "AN"
+            ' Transaccion is "AP" when the text-cast Factura_Devolucion id is null and "AN"
             ' otherwise.
             Dim CaseFactura As New TCase(
-                New TIsNull(New TCast(New TField("FD", "Factura_Id"), TypeField.Integer), New TValue("AP")),
+                New TIsNull(New TCast(New TField("FD", "Factura_Id"), TypeField.Varchar), New TValue("AP")),
                 New TValue("AN"),
                 "Transaccion"
             )
@@ -213,7 +213,7 @@ Partial Public Class TFactura
             ' This is a separate instance for the invoice query, with the same mapping as
             ' CaseFactura.
             Dim CaseFactura_ As New TCase(
-                New TIsNull(New TCast(New TField("FD", "Factura_Id"), TypeField.Integer), New TValue("AP")),
+                New TIsNull(New TCast(New TField("FD", "Factura_Id"), TypeField.Varchar), New TValue("AP")),
                 New TValue("AN"),
                 "Transaccion"
             )

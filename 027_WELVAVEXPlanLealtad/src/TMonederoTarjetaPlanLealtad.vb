@@ -304,12 +304,9 @@ Namespace WELVAVEX.PlanLealtad
                 _Mov.Acumula = pAcumula
                 _Mov.Cancela = pCancela
                 _Mov.Final = _Mov.Inicial + pAcumula - pCancela
-                _Mov.Consecutivo = GetNext_Identity()
-                _Mov.Autorizacion = Format(_Mov.Consecutivo, "000000")
 
                 Dim Ins As New TInsert(_Transaccion.Conexion)
                 Ins.Table = "Monedero_Tarjetas_Mov"
-                Ins.Into("Consecutivo", New TValue(_Mov.Consecutivo))
                 Ins.Into("Emp_Id", New TValue(pEmp_Id))
                 Ins.Into("Monedero_Id", New TValue(_Cols.Monedero_Id))
                 Ins.Into("MonederoTarj_Id", New TValue(_Cols.Id))
@@ -329,6 +326,9 @@ Namespace WELVAVEX.PlanLealtad
                     _MsgError = Ins.MSG_Error
                     Return False
                 End If
+                ' Consecutivo is the table's identity: the movement just written is the last one.
+                _Mov.Consecutivo = GetNext_Identity() - 1
+                _Mov.Autorizacion = Format(_Mov.Consecutivo, "000000")
 
                 Dim Upd As New TUpdate(_Transaccion.Conexion)
                 Upd.Table = "Monedero_Tarjetas"
