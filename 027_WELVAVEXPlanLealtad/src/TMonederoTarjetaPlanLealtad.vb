@@ -315,6 +315,7 @@ Namespace WELVAVEX.PlanLealtad
                 Ins.Into("Factura_Id", New TValue(pTicket))
                 Ins.Into("Mov_Referencia", New TValue(pReferencia))
                 Ins.Into("Mov_Fecha", New TValue(_Mov.Fecha))
+                Ins.Into("Factura_Fecha", New TValue(_Mov.Fecha))
                 Ins.Into("Mov_Inicial", New TValue(_Mov.Inicial))
                 Ins.Into("Mov_Acumula", New TValue(pAcumula))
                 Ins.Into("Mov_Cancela", New TValue(pCancela))

@@ -9,7 +9,7 @@ Imports WELVAVEX.AccesoTablas
 ''' these tests' own; numbers start at random so re-runs find them free.
 ''' </summary>
 Public Class CajaOtrosTrabajosTests
-    Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo), IClassFixture(Of RegistroInventario)
+    Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo), IClassFixture(Of RegistroInventario), IClassFixture(Of RegistroPlanLealtad)
 
     Private Shared ReadOnly Numero As Integer = New Random().Next(100000, 999999)
 
@@ -211,5 +211,92 @@ Public Class CajaOtrosTrabajosTests
         Dim vReimpresion = vServicio.Apartado_Reimprimir(vLlave, vEmp(0), vEmp(1), vCajaId, Numero, 2)
         Assert.NotNull(vReimpresion)
         Assert.Equal(2, vReimpresion.Detalle.Tables("Detalle").Rows.Count)
+    End Sub
+    ' E-wallet: a card of a customer activated with an opening balance of 40 shows the 40 in its statement of the month.
+    <Fact>
+    Public Sub Monedero_TarjetaActivadaConSaldo_LoMuestraSuEstadoDeCuenta()
+        Dim vLlave = Token()
+        Dim vCliente As New TRegCliente With {.Emp_Id = 25804, .Nombre = "Cliente monedero", .Tipo_Id = 1}
+        For Each vTexto In GetType(TRegCliente).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetIndexParameters().Length = 0 AndAlso p.GetValue(vCliente) Is Nothing)
+            vTexto.SetValue(vCliente, "")
+        Next
+        Dim vClienteId = New WCFCatalogoAux().Cliente_Insert(vLlave, vCliente)
+        Assert.StartsWith("ID:", vClienteId)
+        Dim vTarjeta As New TRegMonederoTarjeta
+        For Each vTexto In GetType(TRegMonederoTarjeta).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetIndexParameters().Length = 0 AndAlso p.GetValue(vTarjeta) Is Nothing)
+            vTexto.SetValue(vTarjeta, "")
+        Next
+        vTarjeta.Emp_id = 25804 : vTarjeta.MonederoTarj_id = "M" & Numero : vTarjeta.Monedero_Id = 1 : vTarjeta.MonederoTarj_ClienteId = CInt(vClienteId.Substring(3))
+        vTarjeta.Ingreso = Today : vTarjeta.Fecha_Nacimiento = Today : vTarjeta.Activa = True : vTarjeta.Saldo = 40
+        Assert.Equal("ID:M" & Numero, New WCFCatalogoAux2().Monedero_Tarjeta_Insert(vLlave, vTarjeta))
+        Dim vEstado = New WCFReportes().Generar_Reporte(vLlave, New TParamRep With {.Tipo = TTipoReporte.Mon_Estado_Cuenta, .Empresa = 25804, .Tarjeta = "M" & Numero,
+            .Periodo = Now.ToString("yyyyMM")}).Tables("Mon_Estado_Cuenta").Rows
+        Assert.Equal(40.0, CDbl(Assert.Single(vEstado.Cast(Of DataRow))("Mov_Acumula")))
+    End Sub
+
+    ' E-wallet: the 24-hour amount of a card is what its purchases earned: a purchase of 200 of an article of 10 % in the
+    ' card's plan earns 20.
+    <Fact>
+    Public Sub Monedero_MontoAcumulado24Horas_EsLoQueGanaronSusCompras()
+        Dim vLlave = Token()
+        Dim vArticulo As New TRegArticulo
+        vArticulo.Initialize()
+        vArticulo.Emp_Id = 25805 : vArticulo.Articulo_Id = "B" & Numero : vArticulo.Nombre = "Bonificado"
+        vArticulo.Articulo_Nuevo_Eco_FecInicial = Today : vArticulo.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.Equal("ID:B" & Numero, New WCFCatalogo().Articulo_Insert(vLlave, vArticulo))
+        Dim vPlan As New TRegMonederoPlanLealtad
+        vPlan.Initialize()
+        vPlan.Emp_Id = 25805 : vPlan.Tipo = TTipoPlanMonedero.GiftCard : vPlan.Nombre = "Plan " & Numero : vPlan.Activo = True
+        vPlan.Fecha_Inicio = Today : vPlan.Fecha_Final = Today.AddYears(1)
+        vPlan.Tipo_Lista_Monedero = New List(Of TRegListaPlan) From {New TRegListaPlan With {.Liga_Id = "B" & Numero, .Monedero_Porcentaje = "10"}}
+        Dim vPlanId = New WELVAVEX.ControlBussness.TPlanLealtad().MonederoPlan_Insert(vLlave, vPlan)
+        Assert.StartsWith("ID:", vPlanId)
+        Dim vServicio As New WCFPlanLealtad()
+        Assert.Equal("", vServicio.Monedero_Tarjeta_Activacion_Monto(vLlave, 25805, CInt(vPlanId.Substring(3)), Numero, Numero, 0, 1, 0, "Tarjeta 25805"))
+        Dim vCompra = vServicio.Monedero_Tarjeta_Bonifica(vLlave, 25805, 1, 2, CInt(vPlanId.Substring(3)), CStr(Numero), 77,
+            New List(Of ClsProducto) From {New ClsProducto With {.Articulo = "1-B" & Numero, .Cantidad = 1, .PrecioUnitario = 200, .PrecioTotal = 200}})
+        Assert.True(String.IsNullOrEmpty(vCompra.Mensaje), vCompra.Mensaje)
+        Dim vMonto = New WCFFacturacion().Monedero_Tarjeta_Obtiene_MontoAcumulado_24Horas(vLlave, 25805, CStr(Numero))
+        Assert.Equal(20.0, CDbl(vMonto.Tables(0).Rows(0)("Acumulado")))
+    End Sub
+    ' Top-up log: a sale carrying the payment of a service, then returned, is listed among the service's transactions as annulled.
+    <Fact>
+    Public Sub TransaccionesServicioExterno_ListaLaVentaDevuelta()
+        Dim vLlave = Token()
+        Call New WCFCatalogoAux2().SubDocumento_Insert(vLlave, New TRegSubDocumento With {.Emp_Id = 25806, .Doc_Id = 3, .SubDoc_Id = 1, .Nombre = "Devolucion", .TipoConsecutivo = "NA"})
+        Dim vDatos = FacturaInsertTests.Venta(25806, Numero, 4)
+        vDatos.Tables.Add(FacturaInsertTests.Tabla("ServExterno", "Servicio_Recibo_Numero Factura_Moneda_Tipo_Cambio Comision Servicio_Recibo_Consecutivo pTipoMensaje Proveedor",
+            "Articulo_Id Articulo_Nombre pApMaterno pSKU pTipoServicio NumAutorizacion Mensaje pReferencia Servicio_Agencia Servicio_Empresa " &
+            "Servicio_Recibo_Cliente Servicio_Recibo_Periodo Servicio_Recibo_Conceptos_Informativos Servicio_Recibo_Conceptos_Pagos Servicio_Recibo_Moneda Servicio_Recibo_Estado",
+            "Emp_id", 25806, "TipoDoc_id", 1, "Suc_Id", 1, "Caja_Id", 2, "Factura_Id", CLng(Numero), "Servicio_Id", 4, "Servicio_Nombre", "Luz",
+            "Autorizador_Id", 3, "FechaTransaccion", Now, "Servicio_Recibo_Vencimiento", Now, "pMonto", 113.0, "Servicio_Llave_Consulta", 1,
+            "Factura_Servicio_Externo", Numero, "rCodigoRespuesta", "00"))
+        vDatos.Tables("Encabezado").Columns.Add("Factura_Servicio_Externo", GetType(Integer))
+        vDatos.Tables("Encabezado").Rows(0)("Factura_Servicio_Externo") = Numero
+        Dim vServicio As New WCFFacturacion()
+        Dim vRespuesta = vServicio.Factura_Insert(vLlave, vDatos)
+        Assert.True(vRespuesta = "", vRespuesta)
+
+        Dim vDevolucion = FacturaInsertTests.Venta(25806, Numero + 1, 4)
+        With vDevolucion.Tables("Encabezado")
+            .Columns.Add("AcumMonedero", GetType(Double))
+            .Rows(0)("TipoDoc_id") = TTipoDoc.Devolucion : .Rows(0)("SubDoc_id") = 1 : .Rows(0)("AcumMonedero") = 0
+        End With
+        For Each vColumna In {"AcumMonedero", "PorcMonedero", "Manejo_Costo", "Comision_Adm_Seguro", "Venta_Extraordinaria"}
+            vDevolucion.Tables("Detalle").Columns.Add(vColumna, GetType(Double))
+            vDevolucion.Tables("Detalle").Rows(0)(vColumna) = 0
+        Next
+        vDevolucion.Tables.Add(New DataTable("Impuestos"))
+        vDevolucion.Tables.Add(New DataTable("Descuento"))
+        vDevolucion.Tables.Add(FacturaInsertTests.Tabla("Devolucion", "Devolucion_Numero SubDoc_id_Factura Factura_Numero Serie_id_Factura " &
+            "Resolucion_id_Factura Saldo Gastado Operacion_Id Devolucion_Efectivo Factura_Identificador_FE", "Factura_Folio_Electronico Factura_SubDoc_Tipo_Consecutivo",
+            "Emp_Id", 25806, "Suc_Id", 1, "Caja_Id", 2, "SubDoc_id", 1, "TipoDoc_Factura", 1, "Suc_Factura", 1, "Caja_Factura", 2, "Factura_Id", CLng(Numero),
+            "Cliente_Id", 9L, "Total", 113.0, "Cierre_Id", 4, "Serie_id", "A", "Resolucion_id", "A"))
+        vRespuesta = vServicio.Devolucion_Insert(vLlave, vDevolucion)
+        Assert.True(vRespuesta = "", vRespuesta)
+
+        Dim vLista = vServicio.Obtiene_Transacciones_ServicioExterno(vLlave, 25806, 1, 1, New Date(2031, 7, 1), New Date(2031, 7, 1), CStr(Numero), "Documento", 3)
+        Dim vFila = Assert.Single(vLista.Rows.Cast(Of DataRow))
+        Assert.Equal({CStr(Numero), "AN", "Exitosa"}, {CStr(vFila("Documento")), CStr(vFila("Transaccion")), CStr(vFila("Estado"))})
     End Sub
 End Class
