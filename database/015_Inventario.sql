@@ -160,8 +160,8 @@ CREATE TABLE Recibo (
     PRIMARY KEY (Emp_Id, Suc_Id, Caja_Id, Recibo_Id)
 )
 GO
--- Recibo_Aplicar: each receipt is an instalment of its layaway (Suc_Documento, Caja_Documento, Documento_Id): it
--- lowers the layaway's balance by its total.
+-- Recibo_Aplicar: each receipt is an instalment of its layaway (Apartado of TipoDoc_id 2 keyed by the receipt's
+-- Suc_Documento, Caja_Documento, Documento_Id): it lowers the layaway's balance by its total.
 CREATE TRIGGER dbo.Recibo_Aplicar ON Recibo AFTER INSERT AS
 BEGIN
     SET NOCOUNT ON;

@@ -6,7 +6,8 @@ Imports WELVAVEX.AccesoTablas
 ''' <summary>
 ''' The till's other jobs of WCFFacturacion (home delivery, layaways, gifts, e-wallet cards, card vouchers,
 ''' top-up log, button bars), through the services as the site creates them. Companies 25800-25819 are
-''' these tests' own; numbers start at random so re-runs find them free.
+''' these tests' own, with branches and tills of their own of the seeded company 1; numbers start at random so
+''' re-runs find them free.
 ''' </summary>
 Public Class CajaOtrosTrabajosTests
     Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo), IClassFixture(Of RegistroInventario), IClassFixture(Of RegistroPlanLealtad)
@@ -93,20 +94,11 @@ Public Class CajaOtrosTrabajosTests
         Assert.Equal(0.0, vQueda())
     End Sub
 
-    ' A company and branch of their own, made through the site.
+    ' A branch of its own of the seeded company 1 (whose country format lets a till be made), made through the site.
     Private Shared Function Sucursal(pUsuario As TRegSegUsuario, pNombre As String) As Integer()
-        Dim vEmpresa = New WCFCatalogo().Empresa_Insert(pUsuario.Llave, New TRegEmpresa With {.Nombre = pNombre}, pUsuario)
-        Assert.StartsWith("ID:", vEmpresa)
-        Dim vSucursal = New WCFCatalogo().Sucursal_Insert(pUsuario, New TRegSucursal With {.Emp_Id = CInt(vEmpresa.Substring(3)), .Nombre = pNombre, .Email = "", .Fec_Apertura = Today})
+        Dim vSucursal = New WCFCatalogo().Sucursal_Insert(pUsuario, New TRegSucursal With {.Emp_Id = 1, .Nombre = pNombre, .Email = "", .Fec_Apertura = Today})
         Assert.StartsWith("ID:", vSucursal)
-        ' Its country format (as company 1's) lets a till be made.
-        Dim vParametros = New WCFCatalogo().Parametro_Empresa_List(pUsuario.Llave, CInt(vEmpresa.Substring(3)))
-        For Each vTexto In vParametros.GetType().GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetValue(vParametros) Is Nothing)
-            vTexto.SetValue(vParametros, "")
-        Next
-        vParametros.Emp_id = CInt(vEmpresa.Substring(3)) : vParametros.Formato_Pais = 0
-        Assert.Equal("", New WCFCatalogo().Parametro_Empresa_Save(pUsuario.Llave, vParametros))
-        Return {CInt(vEmpresa.Substring(3)), CInt(vSucursal.Substring(3))}
+        Return {1, CInt(vSucursal.Substring(3))}
     End Function
 
     ' A sale of FacturaInsertTests.Venta of an article of its own (10 in stock in the sale's warehouse 3) for company pEmp, branch pSuc.
@@ -131,7 +123,6 @@ Public Class CajaOtrosTrabajosTests
         Dim vUsuario = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0)
         Dim vLlave = vUsuario.Llave
         Dim vEmp = Sucursal(vUsuario, "Regalias " & Numero)
-        Assert.StartsWith("ID:", New WCFCatalogoAux2().SubDocumento_Insert(vLlave, New TRegSubDocumento With {.Emp_Id = vEmp(0), .Doc_Id = TipoDocumento.Facturacion_Contado, .Nombre = "Factura", .TipoConsecutivo = "NA"}))
         Dim vParametros = New WCFCatalogo().ParametroSucursal_List(vLlave, vEmp(0), vEmp(1))
         For Each vTexto In GetType(TRegParamSucursal).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetValue(vParametros) Is Nothing)
             vTexto.SetValue(vParametros, "")
