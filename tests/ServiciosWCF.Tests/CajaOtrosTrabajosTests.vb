@@ -6,8 +6,8 @@ Imports WELVAVEX.AccesoTablas
 ''' <summary>
 ''' The till's other jobs of WCFFacturacion (home delivery, layaways, gifts, e-wallet cards, card vouchers,
 ''' top-up log, button bars), through the services as the site creates them. Companies 25800-25819 are
-''' these tests' own, with branches and tills of their own of the seeded company 1; numbers start at random so
-''' re-runs find them free.
+''' these tests' own, with branches of their own of the seeded company 7015 and a till of its own of company 1;
+''' numbers start at random so re-runs find them free.
 ''' </summary>
 Public Class CajaOtrosTrabajosTests
     Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo), IClassFixture(Of RegistroInventario), IClassFixture(Of RegistroPlanLealtad)
@@ -94,11 +94,12 @@ Public Class CajaOtrosTrabajosTests
         Assert.Equal(0.0, vQueda())
     End Sub
 
-    ' A branch of its own of the seeded company 1 (whose country format lets a till be made), made through the site.
+    ' A branch of its own of the seeded company 7015 (whose country format lets a till be made and whose branches hold
+    ' no number past the smallint Suc_Id of the gift and receipt tables), made through the site.
     Private Shared Function Sucursal(pUsuario As TRegSegUsuario, pNombre As String) As Integer()
-        Dim vSucursal = New WCFCatalogo().Sucursal_Insert(pUsuario, New TRegSucursal With {.Emp_Id = 1, .Nombre = pNombre, .Email = "", .Fec_Apertura = Today})
+        Dim vSucursal = New WCFCatalogo().Sucursal_Insert(pUsuario, New TRegSucursal With {.Emp_Id = 7015, .Nombre = pNombre, .Email = "", .Fec_Apertura = Today})
         Assert.StartsWith("ID:", vSucursal)
-        Return {1, CInt(vSucursal.Substring(3))}
+        Return {7015, CInt(vSucursal.Substring(3))}
     End Function
 
     ' A sale of FacturaInsertTests.Venta of an article of its own (10 in stock in the sale's warehouse 3) for company pEmp, branch pSuc.
