@@ -58,7 +58,7 @@ Public Class CajaOtrosTrabajosTests
         Dim vLlave = Token()
         Dim vServicio As New WCFFacturacion()
         For Each vEstado In {"EN", "PA", "FA"}
-            Dim vTabla As New DataTable()
+            Dim vTabla As New DataTable("Bitacora")
             For Each vColumna In {"Emp_Id", "TipoDoc_Id", "Suc_Id", "Caja_Id", "Factura_Id", "Referencia", "Autorizador_Id", "Servicio_Id", "Monto",
                                   "BitacoraLocal_Id", "Estado", "Bitacora_Fecha", "Proceso", "Factura_Servicio_Externo", "Servicio_Referencia"}
                 vTabla.Columns.Add(vColumna)
