@@ -304,12 +304,9 @@ Namespace WELVAVEX.PlanLealtad
                 _Mov.Acumula = pAcumula
                 _Mov.Cancela = pCancela
                 _Mov.Final = _Mov.Inicial + pAcumula - pCancela
-                _Mov.Consecutivo = GetNext_Identity()
-                _Mov.Autorizacion = Format(_Mov.Consecutivo, "000000")
 
                 Dim Ins As New TInsert(_Transaccion.Conexion)
                 Ins.Table = "Monedero_Tarjetas_Mov"
-                Ins.Into("Consecutivo", New TValue(_Mov.Consecutivo))
                 Ins.Into("Emp_Id", New TValue(pEmp_Id))
                 Ins.Into("Monedero_Id", New TValue(_Cols.Monedero_Id))
                 Ins.Into("MonederoTarj_Id", New TValue(_Cols.Id))
@@ -318,6 +315,7 @@ Namespace WELVAVEX.PlanLealtad
                 Ins.Into("Factura_Id", New TValue(pTicket))
                 Ins.Into("Mov_Referencia", New TValue(pReferencia))
                 Ins.Into("Mov_Fecha", New TValue(_Mov.Fecha))
+                Ins.Into("Factura_Fecha", New TValue(_Mov.Fecha))
                 Ins.Into("Mov_Inicial", New TValue(_Mov.Inicial))
                 Ins.Into("Mov_Acumula", New TValue(pAcumula))
                 Ins.Into("Mov_Cancela", New TValue(pCancela))
@@ -329,6 +327,9 @@ Namespace WELVAVEX.PlanLealtad
                     _MsgError = Ins.MSG_Error
                     Return False
                 End If
+                ' Consecutivo is the table's identity: the movement just written is the last one.
+                _Mov.Consecutivo = GetNext_Identity() - 1
+                _Mov.Autorizacion = Format(_Mov.Consecutivo, "000000")
 
                 Dim Upd As New TUpdate(_Transaccion.Conexion)
                 Upd.Table = "Monedero_Tarjetas"
