@@ -1353,7 +1353,7 @@ CREATE TABLE INV_Cola_Existencias (
 )
 GO
 -- INV_Cola_Existencias_Aplicar: applies the queued rows as they are queued, so that a caller reads the new stock at
--- once: each row's quantity enters its warehouse's stock (a warehouse that doesn't hold the article yet gets its row),
+-- once: each row's quantity enters its warehouse's stock and firm stock (a warehouse that doesn't hold the article yet gets its row),
 -- an entry that carries its cost (types 2 and 4) first averages the branch cost with the stock held, as the receipts
 -- do, a cost row (3) sets the branch cost and moves no stock; then the rows move to INV_Cola_Existencias_Histo, the
 -- movement rows the kardex reads (a cost row with no quantity). What is still queued (019's stock plus queue) is
@@ -1377,6 +1377,8 @@ BEGIN
     WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Articulo_x_Sucursal.Emp_Id AND I.Suc_Id = Articulo_x_Sucursal.Suc_Id AND I.Articulo_Id = Articulo_x_Sucursal.Articulo_Id AND I.Tipo_Operacion = 3)
     UPDATE Articulo_X_Bodega SET
         AxB_Existencia = ISNULL(AxB_Existencia, 0) + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_Id = Articulo_X_Bodega.Emp_Id AND I.Suc_Id = Articulo_X_Bodega.Suc_Id
+                                                      AND I.Bodega_Id = Articulo_X_Bodega.Bodega_Id AND I.Articulo_Id = Articulo_X_Bodega.Articulo_Id AND ISNULL(I.Tipo_Operacion, 0) <> 3),
+        AxB_Existencia_Firme = ISNULL(AxB_Existencia_Firme, 0) + (SELECT SUM(I.Cola_Cantidad) FROM inserted I WHERE I.Emp_Id = Articulo_X_Bodega.Emp_Id AND I.Suc_Id = Articulo_X_Bodega.Suc_Id
                                                       AND I.Bodega_Id = Articulo_X_Bodega.Bodega_Id AND I.Articulo_Id = Articulo_X_Bodega.Articulo_Id AND ISNULL(I.Tipo_Operacion, 0) <> 3),
         AxB_Fec_Actualizacion = GETDATE()
     WHERE EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Articulo_X_Bodega.Emp_Id AND I.Suc_Id = Articulo_X_Bodega.Suc_Id AND I.Bodega_Id = Articulo_X_Bodega.Bodega_Id
@@ -2317,8 +2319,6 @@ CREATE TABLE Pedido_Detalle (
     Detalle_Comprometido float NULL,
     Detalle_Demanda float NULL,
     Detalle_Pedido_Esp float NULL,
-    AxC_Rotacion_Dias bit NULL,
-    AxC_Rotacion_Maximo float NULL,
     Cedi_Id int NULL
 )
 GO

@@ -5,7 +5,7 @@ Imports ServiciosWCF
 ''' <summary>
 ''' Local purchases and cost adjustments through WCFInventario as the site runs them: an order is created
 ''' and applied (its goods go into transit), its goods receipt applied (stock, cost and transit move), or
-''' the order annulled (its transit leaves); a cost adjustment applied. Company 2260; each test has an
+''' the order annulled (its transit leaves); a cost adjustment applied; a CEDI order's maximum check. Company 2260; each test has an
 ''' article of its own.
 ''' </summary>
 Public Class ComprasLocalesTests
@@ -105,10 +105,8 @@ Public Class ComprasLocalesTests
         Next
     End Sub
 
-    ' An applied CEDI order made by the site is turned into a dispatch by its picking list.
-    <Fact>
-    Public Sub Pedido_Aplicado_PickingListHaceElDespacho()
-        Dim vLlave = Token()
+    ' An applied CEDI order of pCantidad of the article from warehouse 2 of CEDI 1, made by the site; gives its id.
+    Private Shared Function Pedido(pLlave As String, pArticulo As String, pCantidad As Double) As Integer
         Dim vFecha As New Date(2031, 3, 1)
         Dim vPedido As New DataSet
         vPedido.Tables.Add(Tabla("Encabezado", New Dictionary(Of String, Object) From {
@@ -118,18 +116,42 @@ Public Class ComprasLocalesTests
             {"Pedido_Fecha_Prepara", vFecha}, {"Pedido_Usuario_Prepara", 0}, {"Pedido_Lineas", 1}, {"Pedido_Cantidad", 3}, {"Pedido_Tipo_Transito", "N"},
             {"Pedido_Observacion", ""}, {"Pedido_Sugerido", False}, {"Tipo_PVD", 0}, {"Pedido_Saldo_CEDI", False}, {"Prov_Id", 3}, {"Agencia_Id", 1}}))
         vPedido.Tables.Add(Tabla("Detalle", New Dictionary(Of String, Object) From {
-            {"Articulo_Id", Articulo()}, {"SubPedido_Id", 0}, {"Detalle_Transito", False}, {"Detalle_Estado", "AP"}, {"Detalle_Fecha", vFecha},
-            {"Sugerido_Original", 0.0}, {"Detalle_Cantidad", 3.0}, {"Detalle_Despachado", 0.0}, {"Detalle_Despachado_Consig", 0.0}, {"Detalle_Despachado_Firme", 0.0},
+            {"Articulo_Id", pArticulo}, {"SubPedido_Id", 0}, {"Detalle_Transito", False}, {"Detalle_Estado", "AP"}, {"Detalle_Fecha", vFecha},
+            {"Sugerido_Original", 0.0}, {"Detalle_Cantidad", pCantidad}, {"Detalle_Despachado", 0.0}, {"Detalle_Despachado_Consig", 0.0}, {"Detalle_Despachado_Firme", 0.0},
             {"Detalle_Precio_Unitario", 4.0}, {"Detalle_Costo_Bruto", 12.0}, {"Detalle_Descuento", 0.0}, {"Detalle_Impuesto", 0.0}, {"Detalle_Costo_Neto", 12.0},
             {"Sugerido_Diferencia", 0.0}, {"Detalle_Existencia", 0.0}, {"Detalle_Existencia_Cedi", 5.0}, {"Detalle_PromedioVentaDiaria", 0.0},
             {"Detalle_Cant_Transito", 0.0}, {"Detalle_Cantidad_Minima", 0.0}, {"Detalle_Comprometido", 0.0}, {"Detalle_Factor_Unitario", 1},
             {"Detalle_Maximo_Existencia", 0.0}, {"Detalle_Minimo_Existencia", 0.0}, {"Detalle_Rotacion_EnDias", 0.0}}))
-        Dim vServicio As New WCFInventario()
-        Dim vRespuesta = vServicio.Pedido_Insert(vLlave, vPedido)
+        Dim vRespuesta = New WCFInventario().Pedido_Insert(pLlave, vPedido)
         Assert.StartsWith("ID:", vRespuesta)
-        Dim vPedidoId = CInt(vRespuesta.Substring(3))
+        Return CInt(vRespuesta.Substring(3))
+    End Function
+
+    ' An applied CEDI order made by the site is turned into a dispatch by its picking list.
+    <Fact>
+    Public Sub Pedido_Aplicado_PickingListHaceElDespacho()
+        Dim vLlave = Token()
+        Dim vServicio As New WCFInventario()
+        Dim vPedidoId = Pedido(vLlave, Articulo(), 3.0)
         Assert.Equal(1, vServicio.Pedido_Despacho_PickingList(vLlave, Emp, 1, vPedidoId, False, 1).Tables("Picking").Rows.Count)
         Assert.Equal("PR", CStr(Escalar("Select Pedido_Estado From Pedido_Encabezado Where Emp_Id = @p0 And Suc_Id = 1 And Pedido_Id = @p1", Emp, vPedidoId)))
+    End Sub
+
+    ' The order maximum check (Pedido_ValidarMaximoXArticulo) flags an order that takes the article over its maximum
+    ' of 5 in warehouse 2 and passes one that keeps it under.
+    <Fact>
+    Public Sub Pedido_ValidarMaximo_MarcaElQueLoSupera()
+        Dim vLlave = Token()
+        Dim vArticulo = Articulo()
+        Escalar("Insert Into Articulo_x_Compra (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxC_Existencia_Total, AxC_Transito, AxC_Promedio_Diario, AxC_Rotacion_Dias, " &
+                "AxC_Rotacion_Maximo) Values (@p0, 1, 2, @p1, 0, 0, 0, 0, 5)", Emp, vArticulo)
+        For Each vCantidad In {6.0, 3.0}
+            Dim vDatos As New DataSet
+            vDatos.Tables.Add(Tabla("Encabezado", New Dictionary(Of String, Object) From {
+                {"Emp_Id", Emp}, {"Suc_Id", 1}, {"CEDI_Id", 1}, {"Pedido_Id", Pedido(vLlave, vArticulo, vCantidad)}}))
+            Dim vTabla = New WCFInventarioAux().Pedido_ValidarMaximoXArticulo(vLlave, vDatos, 2).Tables(0)
+            Assert.Equal(If(vCantidad > 5, vArticulo, "No hay datos"), CStr(vTabla.Rows(0)(0)))
+        Next
     End Sub
 
     ' Applying an order puts its goods in transit; applying its receipt adds them to the stock, averages
