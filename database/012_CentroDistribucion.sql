@@ -767,7 +767,8 @@ END
 GO
 
 -- TDespacho.NoDespacharDocumento: the dispatch is marked not dispatched; an applied one gives its
--- quantities back to the CEDI and takes them out of the branch's transit, and leaves its guide.
+-- quantities back to the CEDI and takes them out of the branch's transit; one not yet applied releases what the
+-- order committed at the CEDI (as INV_Despacho_SubPed_Aplicar does); it leaves its guide.
 CREATE PROCEDURE dbo.INV_Despacho_SubPed_NoDesp @Emp_Id int, @CEDI_Id int, @Suc_Id int, @Pedido_Id bigint, @SubPedido_Id bigint,
     @Usuario_Id int, @Estado varchar(2), @Guia_Id int
 AS
@@ -795,6 +796,14 @@ BEGIN
           AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Despacho_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id
                 AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.SubPedido_Id = @SubPedido_Id)
     END
+    ELSE
+        UPDATE Articulo_x_Bodega
+        SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) - (SELECT SUM(D.Detalle_Cantidad_Pedida) FROM Inv_Despacho_Detalle D
+                WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
+                  AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
+        WHERE Emp_Id = @Emp_Id AND Suc_Id = @CEDI_Id AND Bodega_Id = @Bodega
+          AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Despacho_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id
+                AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.SubPedido_Id = @SubPedido_Id)
     IF @Guia_Id > 0
         UPDATE Inv_Guia_Detalle SET Estado = 'N'
         WHERE Emp_Id = @Emp_Id AND Guia_Id = @Guia_Id AND Tipo_id = 'DES' AND CEDI_Id = @CEDI_Id AND Suc_Id = @Suc_Id

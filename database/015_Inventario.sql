@@ -161,11 +161,13 @@ CREATE TABLE Recibo (
 )
 GO
 -- Recibo_Aplicar: each receipt is an instalment of its layaway (Apartado of TipoDoc_id 2 keyed by the receipt's
--- Suc_Documento, Caja_Documento, Documento_Id): it lowers the layaway's balance by its total.
+-- Suc_Documento, Caja_Documento, Documento_Id): it lowers the layaway's balance by its total and raises its paid amount by the same.
 CREATE TRIGGER dbo.Recibo_Aplicar ON Recibo AFTER INSERT AS
 BEGIN
     SET NOCOUNT ON;
     UPDATE Apartado SET Apdo_Saldo = Apdo_Saldo - (SELECT SUM(I.Recibo_Total) FROM inserted I WHERE I.Emp_Id = Apartado.Emp_Id AND I.Suc_Documento = Apartado.Suc_Id
+                                                   AND I.Caja_Documento = Apartado.Caja_Id AND I.Documento_Id = Apartado.Factura_Id),
+                        Apdo_Cancelado = ISNULL(Apdo_Cancelado, 0) + (SELECT SUM(I.Recibo_Total) FROM inserted I WHERE I.Emp_Id = Apartado.Emp_Id AND I.Suc_Documento = Apartado.Suc_Id
                                                    AND I.Caja_Documento = Apartado.Caja_Id AND I.Documento_Id = Apartado.Factura_Id)
     WHERE TipoDoc_id = 2 AND EXISTS (SELECT 1 FROM inserted I WHERE I.Emp_Id = Apartado.Emp_Id AND I.Suc_Documento = Apartado.Suc_Id
                                      AND I.Caja_Documento = Apartado.Caja_Id AND I.Documento_Id = Apartado.Factura_Id)

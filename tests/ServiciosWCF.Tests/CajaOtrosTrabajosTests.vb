@@ -154,7 +154,7 @@ Public Class CajaOtrosTrabajosTests
     End Sub
 
     ' Layaways: a layaway of two articles saved as the till sends it (with its down payment of 26) owes the rest; an
-    ' instalment of 50 paid on it lowers its balance by 50, and the layaway is reprinted.
+    ' instalment of 50 paid on it lowers its balance by 50 and raises its paid amount to 76, and the layaway is reprinted.
     <Fact>
     Public Sub Apartado_AbonoBajaElSaldo_YSeReimprime()
         Dim vUsuario = New WCFSeguridad().Seg_Usuario_Login(1, "admin", "Welvavex1", 0)
@@ -198,7 +198,8 @@ Public Class CajaOtrosTrabajosTests
         Recibo(vAbono, vEmp(0), vEmp(1), vCajaId, Numero, 2, 50.0, 200.0)
         vRespuesta = vServicio.Recibo_Insert(vLlave, vAbono)
         Assert.True(vRespuesta = "", vRespuesta)
-        Assert.Equal(150.0, vServicio.Apartado_ListKey(vLlave, vEmp(0), vEmp(1), vCajaId, Numero).Saldo)
+        Dim vApartado = vServicio.Apartado_ListKey(vLlave, vEmp(0), vEmp(1), vCajaId, Numero)
+        Assert.Equal({150.0, 76.0}, {vApartado.Saldo, vApartado.Cancelado})
 
         Dim vReimpresion = vServicio.Apartado_Reimprimir(vLlave, vEmp(0), vEmp(1), vCajaId, Numero, 2)
         Assert.NotNull(vReimpresion)

@@ -143,27 +143,39 @@ Public Class InventarioConteoColasTests
         Assert.NotNull(vRetiros)
         Assert.Equal("", vRetiros.msgError)
     End Sub
-    ' An order of branch 1 applied to the distribution centre 1 with one line, as the CEDI picks it.
-    Private Shared Sub Pedido_Aplicado(pEmp As Integer, pPedido As Integer)
-        Escalar("Insert Into Pedido_Encabezado (Emp_Id, Suc_Id, Pedido_Id, CEDI_Id, Bodega_Cedi, Pedido_Tipo, Pedido_Prefactura, Pedido_Costo_Bruto, Pedido_Descuento, " &
-                "Pedido_Impuesto, Pedido_Costo_Neto, Pedido_Estado, Pedido_Usuario_Crea, Pedido_Fecha_Crea, Pedido_Fecha_Aplica, Pedido_Usuario_Aplica, Pedido_Fecha_Anula, " &
-                "Pedido_Usuario_Anula, Pedido_Fecha_Prepara, Pedido_Usuario_Prepara, Pedido_Lineas, Pedido_Cantidad, Pedido_Costo_Neto_Dolar, Pedido_Tipo_Transito, " &
-                "Pedido_Observacion, Pedido_Sugerido, Tipo_PVD, Pedido_Saldo_CEDI, Pedido_Estado_Interfaz, Tipo_Articulo_Id) " &
-                "Values (@p0, 1, @p1, 1, 1, 1, 0, 10, 0, 0, 10, 'AP', 1, @p2, @p2, 1, @p2, 0, @p2, 1, 1, 2, 0, 'N', '', 0, 0, 0, 'NA', 1)", pEmp, pPedido, New Date(2031, 6, 1))
-        Escalar("Insert Into Pedido_Detalle (Emp_Id, Suc_Id, Pedido_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Estado, Detalle_Costo_Bruto, Detalle_Descuento, " &
-                "Detalle_Impuesto, Detalle_Costo_Neto) Values (@p0, 1, @p1, 1, 'P1', 2, 'AP', 5, 0, 0, 5)", pEmp, pPedido)
+    ' An order of branch 1 to the distribution centre 1 (its warehouse 1) of 2 of P1, saved and applied through the site:
+    ' the apply commits the 2 at the CEDI.
+    Private Shared Sub Pedido_Aplicado(pLlave As String, pEmp As Integer)
+        Dim vPedido As New DataSet
+        vPedido.Tables.Add(FacturaInsertTests.Tabla("Encabezado", "Pedido_Id Cliente_Id Pedido_PreFactura Pedido_Descuento Pedido_Impuesto Pedido_Usuario_Anula " &
+            "Pedido_Usuario_Prepara Tipo_PVD Prov_Id Agencia_Id", "Pedido_Observacion", "Emp_Id", pEmp, "Suc_Id", 1, "CEDI_Id", 1, "Bodega_Cedi", 1, "Pedido_Tipo", 1,
+            "Pedido_Costo_Bruto", 10.0, "Pedido_Costo_Neto", 10.0, "Pedido_Estado", "GU", "Pedido_Usuario_Crea", 1, "Pedido_Fecha_Aplica", Today, "Pedido_Usuario_Aplica", 1,
+            "Pedido_Fecha_Anula", Today, "Pedido_Fecha_Prepara", Today, "Pedido_Lineas", 1, "Pedido_Cantidad", 2, "Pedido_Tipo_Transito", "N", "Pedido_Sugerido", False,
+            "Pedido_Saldo_CEDI", False))
+        vPedido.Tables.Add(FacturaInsertTests.Tabla("Detalle", "SubPedido_Id Sugerido_Original Detalle_Despachado Detalle_Despachado_Consig Detalle_Despachado_Firme " &
+            "Detalle_Descuento Detalle_Impuesto Sugerido_Diferencia Detalle_Existencia Detalle_Existencia_Cedi Detalle_PromedioVentaDiaria Detalle_Rotacion_EnDias " &
+            "Detalle_Minimo_Existencia Detalle_Maximo_Existencia Detalle_Cantidad_Minima Detalle_Cant_Transito Detalle_Comprometido", "", "Articulo_Id", "P1",
+            "Detalle_Transito", False, "Detalle_Estado", "GU", "Detalle_Fecha", Today, "Detalle_Cantidad", 2.0, "Detalle_Precio_Unitario", 5.0, "Detalle_Costo_Bruto", 5.0,
+            "Detalle_Costo_Neto", 5.0, "Detalle_Factor_Unitario", 1))
+        Dim vId = New WCFInventario().Pedido_Insert(pLlave, vPedido)
+        Assert.StartsWith("ID:", vId)
+        vPedido.Tables("Encabezado").Rows(0)("Pedido_Id") = CInt(vId.Substring(3))
+        Assert.Equal("", New WCFInventario().Pedido_Aplicar(pLlave, vPedido, 1))
     End Sub
 
-    ' CEDI dispatch: an applied order is picked as not dispatched; the picking of another one records its start.
+    ' CEDI dispatch: of two applied orders (4 committed), one picked as not dispatched frees its 2; the picking of the other
+    ' records its start.
     <Fact>
     Public Sub Despacho_PedidoNoDespachado_YTiempoDeOtro()
         Dim vEmp = Empresa_Nueva()
         Dim vLlave = Token()
         Articulo(vLlave, vEmp, "P1", 10)
-        Pedido_Aplicado(vEmp, 1)
-        Pedido_Aplicado(vEmp, 2)
+        Pedido_Aplicado(vLlave, vEmp)
+        Pedido_Aplicado(vLlave, vEmp)
+        Assert.Equal(4.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
         Assert.Equal("", New WCFInventario().Pedido_NoDespachar(vLlave, vEmp, 1, 1, 1))
         Assert.Equal("NO", Escalar("Select Desp_Estado From Inv_Despacho_Encabezado Where Emp_Id = @p0 And Pedido_Id = 1", vEmp))
+        Assert.Equal(2.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
 
         Assert.Equal("Picking", New WCFInventario().Pedido_Despacho_PickingList(vLlave, vEmp, 1, 2, False, 1).Tables(0).TableName)
         Dim vTiempo As New TRegDespachoTiempo With {.Emp_Id = vEmp, .CEDI_Id = 1, .Suc_Id = 1, .Pedido_Id = 2, .SubPedido_Id = 1,
