@@ -3106,7 +3106,8 @@ BEGIN
 END
 GO
 -- TYS_Desaplicar_Repuestos: reverses TYS_Aplicar_Repuestos: the applied parts of the repair go back to pending,
--- outside warranty their quantities return to the stock of their warehouse, and the repair has no parts applied.
+-- outside warranty their quantities return to the stock of their warehouse, and the repair has no parts applied
+-- (its applied date goes back to the column's empty date, 1900-01-01, which TTallerReparacion reads as a date).
 CREATE PROCEDURE dbo.TYS_Desaplicar_Repuestos @Emp_Id int, @Taller_Id int, @Reparacion_Id bigint, @EsGarantia bit, @Usuario_Id int AS
 BEGIN
     SET NOCOUNT ON;
@@ -3120,7 +3121,7 @@ BEGIN
                   AND R.Suc_Id = Articulo_x_Bodega.Suc_Id AND R.Bodega_Id = Articulo_x_Bodega.Bodega_Id AND R.Articulo_Id = Articulo_x_Bodega.Articulo_Id);
     UPDATE Taller_Reparacion_Repuesto SET Repuesto_Estado = 'PE', Repuesto_Fec_Actualizacion = GETDATE(), Usuario_Id = @Usuario_Id
     WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id AND Repuesto_Estado = 'AP';
-    UPDATE Taller_Reparacion SET Reparacion_Repuesto_Aplicado = '0', Reparacion_Fecha_Aplicado = NULL, Reparacion_Fec_Actualizacion = GETDATE()
+    UPDATE Taller_Reparacion SET Reparacion_Repuesto_Aplicado = '0', Reparacion_Fecha_Aplicado = '19000101', Reparacion_Fec_Actualizacion = GETDATE()
     WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;
     IF @EsGarantia = 1
         UPDATE Taller_Reparacion SET Articulo_Garantia = 0 WHERE Emp_Id = @Emp_Id AND Taller_Id = @Taller_Id AND Reparacion_Id = @Reparacion_Id;

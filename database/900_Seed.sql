@@ -83,7 +83,12 @@ INSERT INTO Seg_Sucursal_x_Usuario (Emp_Id, Suc_Id, Usuario_Id, SxU_Fec_Actualiz
 GO
 INSERT INTO Seg_Cadena_x_Usuario (Emp_Id, Cadena_Id, Usuario_Id, CxU_Fec_Actualizacion) VALUES (1, 1, 1, '2024-01-01')
 GO
-INSERT INTO Vendedor (Emp_Id, Vendedor_Id, Vendedor_Fec_Actualizacion) VALUES (1, 1, '2024-01-01')
+-- Seller (collector) 1 holds every column Vendedor_Insert (011 TVendedor) writes; a seller made there without an
+-- interface code stores '0' (TValue of Nothing). TVendedor.Record_Load and 006 TRecibos.List read Cadena_Id and
+-- Codigo_Interfaz with no DBNull check, TVendedorxUsuario reads Vendedor_Nombre.
+INSERT INTO Vendedor (Emp_Id, Vendedor_Id, Vendedor_Nombre, Vendedor_Apellido1, Vendedor_Apellido2, Vendedor_Nombre_Completo, Vendedor_Activo,
+    Cadena_Id, Codigo_Interfaz, Vendedor_Fec_Actualizacion)
+VALUES (1, 1, 'Vendedor 1', '', '', 'Vendedor 1', 1, 1, '0', '2024-01-01')
 GO
 INSERT INTO Vendedor_x_Usuario (Emp_Id, Usuario_Id, Vendedor_Id, Ult_Fec_Actualizacion) VALUES (1, 1, 1, '2024-01-01')
 GO
@@ -320,4 +325,9 @@ GO
 INSERT INTO SubDocumento_Tipo_Consecutivo (SubDoc_Tipo_Consecutivo, SubDoc_Tipo_Es_Sucursal_FE) VALUES ('NA', 0)
 GO
 INSERT INTO SubDocumento (Emp_Id, SubDoc_Id, SubDoc_Nombre, Doc_Id, SubDoc_Tipo_Consecutivo, SubDoc_EsFacturaElectronica) VALUES (7015, 701501, 'Factura 7015', 1, 'NA', 0)
+GO
+-- ===== 016 receivables =====
+-- The base currency of company 1 in Monedas (no served operation writes it): the currency 1 the receivable
+-- documents carry, which cxc_Recibos_ListFacturas joins, obtenerMonedaBaseID and Monedas_List read.
+INSERT INTO Monedas (ID, Empresa, Nombre, Nombre_Corto, Descripcion, Es_Base, Fecha_Actualizacion, Codigo) VALUES (1, 1, 'Colones', 'CRC', 'Moneda base', 1, '2024-01-01', '1')
 GO

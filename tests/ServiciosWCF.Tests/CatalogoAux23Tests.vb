@@ -197,12 +197,13 @@ Public Class CatalogoAux23Tests
         End Using
     End Function
 
-    ''' <summary>A repair of its own with 10 units of its own part in warehouse 2 of branch 1, and the grid of
-    ''' its parts: one pending line of 3 units.</summary>
-    Private Shared Function Reparacion(ByRef pDatos As TRegTallerRepuesto) As System.Data.DataSet
-        Dim vReparacion = DateTime.Now.Ticks Mod 1000000000L
+    ''' <summary>A repair of its own made through the site, with 10 units of its own part in warehouse 2 of branch 1,
+    ''' and the grid of its parts: one pending line of 3 units.</summary>
+    Private Function Reparacion(ByRef pDatos As TRegTallerRepuesto) As System.Data.DataSet
+        Dim vRespuesta = New WCFCatalogoAux3().Taller_Reparacion_Insert(Token(), New TRegTallerReparacion With {.Emp_Id = Emp, .Taller_Id = 1, .Suc_Id = 1,
+            .Cliente_Nombre = "Cliente", .Articulo_Id = "T1", .Articulo_Nombre = "Televisor", .Serie = "S1", .Modelo = "M1", .Fecha_Venta = Today, .Estado = 1, .Fecha = Today})
+        Dim vReparacion = CLng(vRespuesta.Substring(3))
         Escalar("Insert Into Articulo_x_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Comprometido) Values (@p0, 1, 2, @p1, 10, 0)", Emp, "R" & vReparacion)
-        Escalar("Insert Into Taller_Reparacion (Emp_Id, Taller_Id, Reparacion_Id, Articulo_Garantia) Values (@p0, 1, @p1, 0)", Emp, vReparacion)
         pDatos = New TRegTallerRepuesto With {.Emp_Id = Emp, .Taller_Id = 1, .Reparacion_Id = vReparacion, .Suc_Id = 1, .Bodega_Id = 2, .Usuario_Id = 1, .Tecnico_Id = 1}
         Dim vDetalle As New System.Data.DataSet
         Dim vTabla = vDetalle.Tables.Add()
@@ -227,6 +228,7 @@ Public Class CatalogoAux23Tests
         Assert.Equal("", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Desaplicar(llave, datos, detalle, False))
         Assert.Equal(10, New WCFCatalogoAux3().Taller_Reparacion_Repuesto_Verificar_Existencia(llave, Emp, 1, 2, articuloId))
         Assert.Equal("PE", New WCFCatalogoAux3().Taller_Reparacion_Repuesto_ListKey(llave, Emp, 1, datos.Reparacion_Id, 1).Estado)
+        Assert.False(New WCFCatalogoAux3().Taller_Reparacion_ListKey(llave, Emp, 1, datos.Reparacion_Id).Repuestos_Aplicados)
     End Sub
 
     <Fact>

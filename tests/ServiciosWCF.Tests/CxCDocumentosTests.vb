@@ -123,6 +123,16 @@ Public Class CxCDocumentosTests
         Assert.Equal(100.0, vServicio.CxC_Notas_ListKey(Token(), 159, 3, "N159-1").Monto)
         Assert.Equal(900.0, CDbl(vServicio.CxC_Facturas_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 4, .Id_String = "F159-1"}).Tables(0).Rows.Cast(Of DataRow).Single()("Saldo")))
         Assert.Equal("Devolucion", CStr(vServicio.CxC_Notas_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 3, .Id_String = "N159-1"}).Tables(0).Rows.Cast(Of DataRow).Single()("Concepto")))
+
+        ' An invoice in state 3 is listed for a receipt of its customer (by the customer's id), in the base currency.
+        Assert.Equal("", vServicio.CxC_Facturas_Insertar_Factura(Token(), New TRegCxCFacturas With {.Empresa = 159, .Tipo = 4, .Numero = "F159-2", .Cliente = 1590000001,
+            .Fecha = New Date(2026, 1, 5), .Vencimiento = New Date(2026, 1, 5), .Monto = 1000, .Saldo = 1000, .Estado = 3, .Moneda = 1, .Concepto = "Factura", .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5)}, Cuentas("1101", 1000)))
+        ConInterfaz(TTipoInterfaz.ASIENTOS_ALEGRA,
+            Sub()
+                Dim vCliente = vServicio.cxc_Clientes_ListKey(Token(), "1590000001", 159).Id
+                Dim vFila = vServicio.cxc_Recibos_ListFacturas(Token(), New ParamFilter With {.Empresa = 159, .Cliente = vCliente}).Tables(0).Rows.Cast(Of DataRow).Single()
+                Assert.Equal("F159-2|CRC", vFila("Numero") & "|" & vFila("Moneda_Nombre"))
+            End Sub)
     End Sub
 
     ' Receipts (Sage) paid in cash and by cheque under an open till closing pay an invoice: each is read

@@ -178,10 +178,15 @@ Public Class HandheldSapExpressTests
         vRecibo.Detalle = New DataSet() : vRecibo.Detalle.Tables.Add(New DataTable())
         Dim vId = New WCFCuentasXCobrar().AplicarRecibo(vLlave, vRecibo, Nothing, "", "", 0, Nothing, 0)
         Assert.StartsWith("ID:", vId)
+        ' A receipt of the seeded collector 1 too: both are listed, and collector 1 is read by its key.
+        vRecibo.Cobrador = 1
+        Dim vId1 = New WCFCuentasXCobrar().AplicarRecibo(vLlave, vRecibo, Nothing, "", "", 0, Nothing, 0)
+        Assert.StartsWith("ID:", vId1)
+        Assert.Equal("0", New WCFCatalogo().Vendedor_ListKey(vLlave, 1, 1).Codigo_Interfaz)
 
         Dim vRecibos = New WCFSAP().ListarRecibosCredito(vLlave, 1, 1).Where(Function(r) r.Cliente_Codigo_Interfaz = vCodigo).ToArray()
-        Assert.Equal(vId.Substring(3), CStr(Assert.Single(vRecibos).Recibo_id))
-        vRecibos(0).Num_Recibo_SAP = 777
+        Assert.Equal({vId.Substring(3), vId1.Substring(3)}, vRecibos.Select(Function(r) CStr(r.Recibo_id)).OrderBy(Function(r) CLng(r)).ToArray())
+        vRecibos(0).Num_Recibo_SAP = 777 : vRecibos(1).Num_Recibo_SAP = 778
         Assert.Equal("", New WCFSAP().AsignarNumeroRecibo(vLlave, vRecibos))
         Assert.Empty(New WCFSAP().ListarRecibosCredito(vLlave, 1, 1).Where(Function(r) r.Cliente_Codigo_Interfaz = vCodigo))
     End Sub
