@@ -109,7 +109,7 @@ CREATE TABLE Inv_Despacho_Detalle_Lote (
 GO
 
 CREATE TABLE Inv_Despacho_Tiempo (
-    Consecutivo bigint NULL,
+    Consecutivo bigint NULL DEFAULT 0,
     Emp_Id int NOT NULL,
     CEDI_Id int NOT NULL,
     Suc_Id int NOT NULL,
@@ -425,7 +425,7 @@ CREATE TABLE PV_Proforma_Encabezado (
     Proforma_Credito int NULL,
     Usuario_Id int NULL,
     Proforma_Cliente varchar(255) NULL,
-    Proforma_Cliente_Ruta varchar(255) NULL,
+    Proforma_Cliente_Ruta int NULL,
     Proforma_Nota_Encabezado varchar(500) NULL,
     Proforma_Nota_Pie varchar(500) NULL,
     Proforma_Exento float NULL,

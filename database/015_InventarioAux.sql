@@ -43,7 +43,7 @@ CREATE TABLE PV_Prefactura_Encabezado (
     Prefactura_Fecha datetime NULL,
     Prefactura_Fecha_Vencimiento datetime NULL,
     Prefactura_Cliente varchar(255) NULL,
-    Prefactura_Cliente_Ruta varchar(255) NULL,
+    Prefactura_Cliente_Ruta int NULL,
     Prefactura_Credito int NULL,
     Prefactura_Observacion varchar(500) NULL,
     Prefactura_Nota_Encabezado varchar(500) NULL,

@@ -509,7 +509,7 @@ GO
 
 -- TRetiroCaja.vb:1008 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Monedas (
-    Retiro_Estado varchar(255) NULL,
+    Retiro_Estado varchar(255) NULL DEFAULT 'AP',
     Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,

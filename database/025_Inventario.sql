@@ -1081,7 +1081,7 @@ CREATE TABLE Deposito_AjusteManual (
     Cierre_Id int NULL,
     Retiro_Id int NULL,
     Ajuste_Cuenta varchar(200) NULL,
-    Moneda_Cambio varchar(200) NULL,
+    Moneda_Cambio float NULL,
     Moneda_Monto float NULL
 )
 GO

@@ -1488,7 +1488,7 @@ Public Class TDepositoRetiro
 						' Caja_Id and Cierre_Id in the currency branch. The union takes its column
 						' names from the first query, so Ajuste_id arrives as Retiro_Id.
 						oData1.Selected(New TCast(New TValue(0), TypeField.Entero))
-						oData1.Selected(New TCast(New TValue(0), TypeField.Numerico))
+						oData1.Selected(New TCast(New TValue(0), TypeField.Entero))
 						oData1.Selected(New TField("A", "Ajuste_id"))
 						oData1.Selected(New TField("A", "Moneda_Id"))
 						oData1.Selected(New TField("A", "Ajuste_Total"))
@@ -1665,17 +1665,17 @@ Public Class TDepositoRetiro
 
 	''' <summary>
 	''' Defino_Totales_X_Moneda looks this table up by the name tmp. Merge fills it from the union
-	''' by column name.
+	''' by column name, and throws unless each column has the union's type (int ids, float amounts).
 	''' </summary>
 	Private Function Defino_Tabla_Tmp() As DataTable
 		Dim oData As New DataTable("tmp")
 
 		'Monedas
-		oData.Columns.Add(New DataColumn("Caja_Id", Type.GetType("System.Int16")))
+		oData.Columns.Add(New DataColumn("Caja_Id", Type.GetType("System.Int32")))
 		oData.Columns.Add(New DataColumn("Cierre_Id", Type.GetType("System.Int32")))
 		oData.Columns.Add(New DataColumn("Retiro_Id", Type.GetType("System.Int32")))
 		oData.Columns.Add(New DataColumn("Moneda_Id", Type.GetType("System.Int32")))
-		oData.Columns.Add(New DataColumn("Moneda_Monto", Type.GetType("System.Decimal")))
+		oData.Columns.Add(New DataColumn("Moneda_Monto", Type.GetType("System.Double")))
 		oData.Columns.Add(New DataColumn("Moneda_Monto_Base", Type.GetType("System.Double")))
 		Return (oData)
 	End Function

@@ -54,8 +54,8 @@ Public Class InventarioAuxJobsTests
         Assert.Equal("Arroz", vDatos.Tables("Detalle").Rows(0)("Articulo_Nombre"))
     End Sub
 
-    ' Dispatch times: starting the preparation writes the history and marks the header started;
-    ' a second start is refused.
+    ' Dispatch times: starting the preparation writes the history line, read by its key, and marks
+    ' the header started; a second start is refused.
     <Fact>
     Public Sub DespachoTiempo_IniciaUnaVez()
         Despacho(2231, "NO")
@@ -65,6 +65,7 @@ Public Class InventarioAuxJobsTests
             .Estado = "IN", .Usuario = "admin", .Password = "Welvavex1"}
         Assert.Equal("", vServicio.Inv_Despacho_Tiempo_Insert(vLlave, vTiempo))
         Assert.Equal("IN", Escalar("Select Desp_Estado_Despacho From Inv_Despacho_Encabezado Where Emp_Id = 2231"))
+        Assert.Equal("IN", vServicio.Inv_Despacho_Tiempo_ListKey(vLlave, 2231, 1, 2, 7, 1, 1).Estado)
         Assert.Equal("El SubPedido, ya INICIO su preparacion!", vServicio.Inv_Despacho_Tiempo_Insert(vLlave, vTiempo))
     End Sub
 

@@ -136,12 +136,37 @@ Public Class InventarioConteoColasTests
         Assert.Null(vServicio.Inv_Demanda_ListKey(vLlave, vDemanda.Demanda_Id))
     End Sub
 
-    ' Deposits: the applied withdrawals of a foreign currency are listed without error.
+    ' Deposits: a till's withdrawal of 100 in a foreign currency at 36.5 is listed among the applied ones of that
+    ' currency at 3650, and once deposited (3650 in the currency's total) it is no longer listed.
     <Fact>
-    Public Sub Deposito_RetirosAplicadosEnMonedaExtranjera()
-        Dim vRetiros = New WCFInventarioAux().Deposito_Retiros_Aplicados(Token(), New ParamFilter With {.Empresa = Empresa_Nueva(), .Sucursal = 1, .Moneda = 2})
-        Assert.NotNull(vRetiros)
-        Assert.Equal("", vRetiros.msgError)
+    Public Sub Deposito_RetiroEnMonedaExtranjeraListadoYDepositado()
+        Dim vLlave = Token()
+        Dim vEmp = Empresa_Nueva()
+        Dim vMoneda = CInt(New WCFCatalogoAux().Moneda_Insert(vLlave, New TRegMoneda With {.Emp_Id = vEmp, .Nombre = "Dolar", .Simbolo = "$", .Activa = True, .Codigo_Interfaz = ""}).Substring(3))
+        Dim vRetiro As New TRegCajaRetiro
+        vRetiro.Initialize()
+        vRetiro.Emp_id = vEmp : vRetiro.Suc_id = 1 : vRetiro.Caja_id = 1 : vRetiro.Cierre_id = 1 : vRetiro.Retiro_id = 1 : vRetiro.Usuario_id = 1 : vRetiro.Fecha = Now : vRetiro.MonedaExt = 3650
+        vRetiro.Detalle = New Data.DataSet
+        Dim vMonedas = vRetiro.Detalle.Tables.Add("Monedas")
+        vMonedas.Columns.Add("Moneda_id", GetType(Integer)) : vMonedas.Columns.Add("Moneda_Monto", GetType(Double)) : vMonedas.Columns.Add("Moneda_Cambio", GetType(Double))
+        vMonedas.Rows.Add(vMoneda, 100.0, 36.5)
+        vRetiro.Detalle.Tables.Add("Tarjetas") : vRetiro.Detalle.Tables.Add("Cheques")
+        Assert.Equal("ID:1", New WCFFacturacion().OperacionCaja_Retiro(vLlave, vRetiro))
+
+        Dim vServicio As New WCFInventarioAux()
+        Dim vFiltro As New ParamFilter With {.Empresa = vEmp, .Sucursal = 1, .Moneda = vMoneda}
+        Dim vRetiros = vServicio.Deposito_Retiros_Aplicados(vLlave, vFiltro).Datos.Tables("RetirosAplicados")
+        Assert.Equal(3650.0, CDbl(Assert.Single(vRetiros.Rows.Cast(Of Data.DataRow))("Moneda_Monto")))
+        Dim vDeposito As New TRegDepositoRetiro
+        vDeposito.Initialize()
+        vDeposito.Emp_Id = vEmp : vDeposito.Suc_Id = 1 : vDeposito.Deposito_Fecha = Today : vDeposito.Usuario_id = 1 : vDeposito.Moneda_id = vMoneda
+        vDeposito.Detalle = New Data.DataSet
+        vDeposito.Detalle.Tables.Add("DepositoDetalle")
+        vRetiros.TableName = "RetirosDepositados"
+        vDeposito.Detalle.Tables.Add(vRetiros.Copy)
+        Assert.Equal("ID:1", vServicio.Deposito_Insert(vLlave, vDeposito))
+        Assert.Equal(3650.0, CDbl(Escalar("Select Deposito_Monto From Deposito_Moneda Where Emp_Id = @p0", vEmp)))
+        Assert.Null(vServicio.Deposito_Retiros_Aplicados(vLlave, vFiltro).Datos)
     End Sub
     ' An order of branch 1 applied to the distribution centre 1 with one line, as the CEDI picks it.
     Private Shared Sub Pedido_Aplicado(pEmp As Integer, pPedido As Integer)
