@@ -358,6 +358,7 @@ sealed partial class Session(TcpClient client)
         if (first == "insert" && t.Any(x => x.IsAny("exec", "execute"))) { InsertExec(t, w, doneToken); return; }
         if (first is "exec" or "execute") { Exec(t, w, doneToken); return; }
         if (formatOnly && first != "select") { Tds.WriteDone(w, doneToken, more, 0); return; }
+        if (first is "insert" or "update") Translator.EmptyNumbers(t, NumberColumns);
         string sql = Translator.Translate(t, context);
         Execute(sql, t, w, doneToken, first is "insert" or "update" or "delete" or "select" or "merge");
         if (first is "create" or "alter" or "drop") Ddl(t);
@@ -570,6 +571,15 @@ sealed partial class Session(TcpClient client)
         };
         WriteResult(w, columns, rows);
         Tds.WriteDone(w, doneToken, 0x11, rows.Count);
+    }
+
+    HashSet<string> NumberColumns(string table)
+    {
+        var columns = new HashSet<string>();
+        using var command = new NpgsqlCommand("SELECT col FROM sqlserver_columns WHERE tbl = @t AND type IN ('int', 'bigint', 'smallint', 'tinyint', 'bit', 'float', 'real', 'money', 'smallmoney')", pg);
+        command.Parameters.AddWithValue("t", table);
+        using (var reader = command.ExecuteReader()) while (reader.Read()) columns.Add(reader.GetString(0));
+        return columns;
     }
 
     // After CREATE/ALTER/DROP TABLE: keep the SQL Server names and types of the columns.

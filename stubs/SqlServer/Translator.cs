@@ -338,6 +338,36 @@ static class Translator
         return Text(t);
     }
 
+    // SQL Server turns an empty text given to an integer, bit, float or money column into 0, where PostgreSQL refuses it:
+    // INSERT INTO T (a, ...) VALUES ('', ...) and UPDATE T SET a = ''. numbers gives a table's columns of those types.
+    public static void EmptyNumbers(List<Tok> t, Func<string, HashSet<string>> numbers)
+    {
+        if (!t.Any(EmptyText)) return;
+        bool insert = t[Next(t, -1)].Is("insert");
+        int stop = insert ? t.FindIndex(x => x.IsSym("(")) : t.FindIndex(x => x.Is("set"));
+        if (stop <= 0) return;
+        var columns = numbers(ColumnName(t[Prev(t, stop)]));
+        if (columns.Count == 0) return;
+        if (!insert)
+        {
+            for (int i = stop; i < t.Count && !t[i].IsAny("from", "where"); i++)
+                if (EmptyText(t[i]) && t[Prev(t, i)].IsSym("=") && columns.Contains(ColumnName(t[Prev(t, Prev(t, i))]))) t[i] = Raw("0");
+            return;
+        }
+        int values = t.FindIndex(stop, x => x.Is("values"));
+        if (values < 0 || !NextTok(t, values).IsSym("(")) return;
+        var names = Arguments(t, stop, Close(t, stop));
+        var items = Arguments(t, Next(t, values), Close(t, Next(t, values)));
+        for (int i = 0; i < Math.Min(names.Count, items.Count); i++)
+        {
+            int v = Next(t, items[i].From - 1);
+            if (EmptyText(t[v]) && Next(t, v) == items[i].To && columns.Contains(ColumnName(t[Next(t, names[i].From - 1)]))) t[v] = Raw("0");
+        }
+    }
+
+    static bool EmptyText(Tok x) => x.Kind == K.Str && x.Text.TrimStart('N', 'n') == "''";
+    static string ColumnName(Tok x) => x.Text.Trim('"').ToLowerInvariant();
+
     static void Remove(List<Tok> t, int from, int to) => t.RemoveRange(from, to - from + 1);
 
     // The first SELECT's "A.col alias" / "A.col AS alias" items, by A.col.

@@ -44,7 +44,7 @@ Public Class InventarioAuxMas2Tests
     End Sub
 
     ' Pre-invoices and quotes (012 TPrefacProforma): one of two discounted lines saved through
-    ' PrefacProforma_Insert reads back through PrefacProforma_ListKey with its header and lines.
+    ' PrefacProforma_Insert reads back through PrefacProforma_ListKey with its header and lines (an empty route as 0).
     <Theory>
     <InlineData(WELVAVEX.AccesoTablas.tipoFactura.Prefactura)>
     <InlineData(WELVAVEX.AccesoTablas.tipoFactura.Proforma)>
@@ -72,7 +72,7 @@ Public Class InventarioAuxMas2Tests
         Next
         vEncabezado.Columns.Add("PrefacProf_Transporte", GetType(Boolean))
         vEncabezado.Rows.Add(2254, 1, 9, 1, 3, 0, 0, 0, 0, 1, 0, 5, 150, 0, 200, 200, 20, 0, 23.4, 203.4, 0, 10, 0, 0,
-                             Date.Today, Date.Today.AddDays(8), Date.Today, Date.Today, "Obra", "", "", "Ana Mora", "0", "GU", "1-234", "Ana Mora", "San José",
+                             Date.Today, Date.Today.AddDays(8), Date.Today, Date.Today, "Obra", "", "", "Ana Mora", "", "GU", "1-234", "Ana Mora", "San José",
                              "", "", "", False)
         Dim vDetalle = vDatos.Tables.Add("Detalle")
         For Each vColumna In {"Emp_Id", "Suc_Id", "Detalle_CantXEmp"}
@@ -108,6 +108,7 @@ Public Class InventarioAuxMas2Tests
         Dim vCabeza = vLeido.Tables("Encabezado").Rows(0)
         Assert.Equal(203.4, CDbl(vCabeza("PrefacProf_Total")))
         Assert.Equal("Ana Mora", vCabeza("Identificacion_Nombre"))
+        Assert.Equal(0, CInt(vCabeza("PrefacProf_Cliente_Ruta")))
         Dim vLineas = vLeido.Tables("Detalle").Select("", "Detalle_Id")
         Assert.Equal({"A1", "A2"}, vLineas.Select(Function(r) CStr(r("Articulo_Id"))))
         Assert.Equal(10.0, CDbl(vLineas(1)("Detalle_Descuento_Monto")))
