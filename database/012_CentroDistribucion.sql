@@ -689,12 +689,24 @@ BEGIN
 END
 GO
 
--- TDespacho.Activar: a dispatch marked not dispatched (NO) goes back to prepared.
+-- TDespacho.Activar: a dispatch marked not dispatched (NO) goes back to prepared and commits its requested
+-- quantities at the CEDI again (the reverse of INV_Despacho_SubPed_NoDesp's release; applying it releases them).
 CREATE PROCEDURE dbo.INV_Despacho_SubPed_Activar @Emp_Id int, @CEDI_Id int, @Suc_Id int, @Pedido_Id bigint, @SubPedido_Id bigint,
     @Usuario_Id int
 AS
 BEGIN
     SET NOCOUNT ON;
+    DECLARE @Bodega int
+    SELECT @Bodega = Bodega_CEDI FROM Inv_Despacho_Encabezado
+    WHERE Emp_Id = @Emp_Id AND CEDI_Id = @CEDI_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id AND SubPedido_Id = @SubPedido_Id
+      AND Desp_Estado = 'NO'
+    UPDATE Articulo_x_Bodega
+    SET AxB_Comprometido = ISNULL(AxB_Comprometido, 0) + (SELECT SUM(D.Detalle_Cantidad_Pedida) FROM Inv_Despacho_Detalle D
+            WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id
+              AND D.SubPedido_Id = @SubPedido_Id AND D.Articulo_Id = Articulo_x_Bodega.Articulo_Id)
+    WHERE Emp_Id = @Emp_Id AND Suc_Id = @CEDI_Id AND Bodega_Id = @Bodega
+      AND Articulo_Id IN (SELECT D.Articulo_Id FROM Inv_Despacho_Detalle D WHERE D.Emp_Id = @Emp_Id AND D.CEDI_Id = @CEDI_Id
+            AND D.Suc_Id = @Suc_Id AND D.Pedido_Id = @Pedido_Id AND D.SubPedido_Id = @SubPedido_Id)
     UPDATE Inv_Despacho_Encabezado
     SET Desp_Estado = 'PR', Desp_Fecha_Activado = GETDATE(), Desp_Usuario_Activa = @Usuario_Id
     WHERE Emp_Id = @Emp_Id AND CEDI_Id = @CEDI_Id AND Suc_Id = @Suc_Id AND Pedido_Id = @Pedido_Id

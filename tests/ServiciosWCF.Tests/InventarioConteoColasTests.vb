@@ -188,8 +188,8 @@ Public Class InventarioConteoColasTests
         Assert.Equal("", New WCFInventario().Pedido_Aplicar(pLlave, vPedido, 1))
     End Sub
 
-    ' CEDI dispatch: of two applied orders (4 committed), one picked as not dispatched frees its 2; the picking of the other
-    ' records its start.
+    ' CEDI dispatch: of two applied orders (4 committed), one picked as not dispatched frees its 2, reactivated commits them
+    ' again and applied releases them once; the picking of the other records its start.
     <Fact>
     Public Sub Despacho_PedidoNoDespachado_YTiempoDeOtro()
         Dim vEmp = Empresa_Nueva()
@@ -200,6 +200,10 @@ Public Class InventarioConteoColasTests
         Assert.Equal(4.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
         Assert.Equal("", New WCFInventario().Pedido_NoDespachar(vLlave, vEmp, 1, 1, 1))
         Assert.Equal("NO", Escalar("Select Desp_Estado From Inv_Despacho_Encabezado Where Emp_Id = @p0 And Pedido_Id = 1", vEmp))
+        Assert.Equal(2.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
+        Assert.Equal("", New WCFInventarioAux().Despacho_Activar(vLlave, vEmp, 1, 1, 1, 1, 1))
+        Assert.Equal(4.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
+        Assert.Null(New WCFInventarioAux().Despacho_Aplicar(vLlave, vEmp, 1, 1, 1, 1, 1, 0).MSG_Error)
         Assert.Equal(2.0, New WCFCatalogoAux().AXB_ListKey(vLlave, vEmp, 1, 1, "P1").Comprometido)
 
         Assert.Equal("Picking", New WCFInventario().Pedido_Despacho_PickingList(vLlave, vEmp, 1, 2, False, 1).Tables(0).TableName)
