@@ -84,7 +84,7 @@ Partial Public Class TCXCRecibo
             Sql.Where(New TField("A", "Moneda"), OperadoresFiltros._Igual, New TField("B", "ID"))
             Sql.Where(New TField("A", "Empresa"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
             Sql.Where(New TField("A", "Cliente"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
-            Sql.Where(New TField("A", "Estado"), OperadoresFiltros._Igual, New TValue(3))
+            Sql.Where(New TField("A", "Estado"), OperadoresFiltros._enConjunto, New TConjunto("1, 3"))
             ' The balance is rounded to 2 decimals first, so leftovers such as 0.004 count as paid
             ' and the document is not listed.
             Sql.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros._noIgual, New TValue(0))
@@ -139,7 +139,7 @@ Partial Public Class TCXCRecibo
             SqlN.Where(New TField("A", "Cliente"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
             ' Only notes of Tipo 4 are listed.
             SqlN.Where(New TField("A", "Tipo"), OperadoresFiltros._Igual, New TValue(4))
-            ' Notes are accepted in Estado 1 or 3, while invoices need Estado 3.
+            ' Notes are accepted in Estado 1 or 3, as invoices are.
             SqlN.Where(New TField("A", "Estado"), OperadoresFiltros._enConjunto, New TConjunto("1, 3"))
 
             SqlN.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros._noIgual, New TValue(0))

@@ -124,20 +124,20 @@ Public Class CxCDocumentosTests
         Assert.Equal(900.0, CDbl(vServicio.CxC_Facturas_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 4, .Id_String = "F159-1"}).Tables(0).Rows.Cast(Of DataRow).Single()("Saldo")))
         Assert.Equal("Devolucion", CStr(vServicio.CxC_Notas_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 3, .Id_String = "N159-1"}).Tables(0).Rows.Cast(Of DataRow).Single()("Concepto")))
 
-        ' An invoice in state 3 is listed for a receipt of its customer (by the customer's id), in the base currency.
+        ' Invoices in state 1 and 3 are listed for a receipt of their customer (by the customer's id), in the base currency.
         Assert.Equal("", vServicio.CxC_Facturas_Insertar_Factura(Token(), New TRegCxCFacturas With {.Empresa = 159, .Tipo = 4, .Numero = "F159-2", .Cliente = 1590000001,
             .Fecha = New Date(2026, 1, 5), .Vencimiento = New Date(2026, 1, 5), .Monto = 1000, .Saldo = 1000, .Estado = 3, .Moneda = 1, .Concepto = "Factura", .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5)}, Cuentas("1101", 1000)))
         ConInterfaz(TTipoInterfaz.ASIENTOS_ALEGRA,
             Sub()
                 Dim vCliente = vServicio.cxc_Clientes_ListKey(Token(), "1590000001", 159).Id
-                Dim vFila = vServicio.cxc_Recibos_ListFacturas(Token(), New ParamFilter With {.Empresa = 159, .Cliente = vCliente}).Tables(0).Rows.Cast(Of DataRow).Single()
-                Assert.Equal("F159-2|CRC", vFila("Numero") & "|" & vFila("Moneda_Nombre"))
+                Dim vFilas = vServicio.cxc_Recibos_ListFacturas(Token(), New ParamFilter With {.Empresa = 159, .Cliente = vCliente}).Tables(0).Rows.Cast(Of DataRow)
+                Assert.Equal("F159-1|CRC;F159-2|CRC", String.Join(";", vFilas.Select(Function(f) f("Numero") & "|" & f("Moneda_Nombre"))))
             End Sub)
     End Sub
 
-    ' Receipts (Sage) paid in cash and by cheque under an open till closing pay an invoice: each is read
+    ' Receipts (Sage) paid in cash and by cheque under an open till closing pay a credit invoice: each is read
     ' by its key and listed by it, its payment totals are kept by method, the closing totals them all and
-    ' the invoice's balance drops by both.
+    ' the invoice's balance drops by both. Partly paid (Estado 1), the invoice stays in the receipt's list.
     <Fact>
     Public Sub Recibos_SeLeenSeListanYTotalizanSusPagosYLosDelCierre()
         Limpiar()
@@ -151,12 +151,12 @@ Public Class CxCDocumentosTests
         Assert.Equal("1590000001", vServicio.cxc_Clientes_Insert(Token(), New TRegCliente With {.Cadena_Id = 159, .Nombre = "Ferreteria Sur", .Plazo = 30}))
         Assert.Equal("", New WCFContabilidad().CatalogoConta_Insert(Token(), New TRegCatalogoConta With {.Empresa = 159, .Cuenta = "1101", .Nombre = "Clientes", .Padres = "", .Nivel = 1, .Estado = 1, .Actualizacion = Today}))
         Assert.Equal("", vServicio.CxC_Facturas_Insertar_Factura(Token(), New TRegCxCFacturas With {.Empresa = 159, .Tipo = 4, .Numero = "F159-1", .Cliente = 1590000001,
-            .Fecha = New Date(2026, 1, 5), .Vencimiento = New Date(2026, 1, 5), .Monto = 1000, .Saldo = 1000, .Estado = 1, .Moneda = 1, .Concepto = "Factura",
-            .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5)}, Cuentas("1101", 1000)))
+            .Fecha = New Date(2026, 1, 5), .Vencimiento = New Date(2026, 1, 5), .Monto = 800, .Saldo = 800, .Estado = 1, .Moneda = 1, .Concepto = "Factura",
+            .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5)}, Cuentas("1101", 800)))
         Dim vNumeros As New List(Of String)
         ConInterfaz(TTipoInterfaz.Sage,
             Sub()
-                For Each vMontos In {({50.0, 30.0}), ({20.0, 0.0})}
+                For Each vMontos In {({200.0, 100.0}), ({500.0, 0.0})}
                     Dim vPagos As New DataTable()
                     For Each vColumna In {"Tipo_Id", "Numero", "Descripcion", "Aprovacion", "Moneda_Id", "Banco_Id", "MonederoTarj_Id", "Tarjeta_id", "Total", "Total_Moneda",
                                           "Total_Tipo_Cambio", "Suc_Ref", "Caj_Ref", "Fac_Ref", "Autorizador_Id"}
@@ -168,7 +168,7 @@ Public Class CxCDocumentosTests
                     For Each vColumna In {"Tipo", "TipoDoc", "Numero", "ID", "Fecha", "Moneda", "Saldo", "Saldo_nuevo", "Mora", "Mora_nuevo", "Abono", "Tramite"}
                         vDetalle.Columns.Add(vColumna, GetType(Object))
                     Next
-                    Dim vSaldo = 1000.0 - 80.0 * vNumeros.Count
+                    Dim vSaldo = 800.0 - 300.0 * vNumeros.Count
                     vDetalle.Rows.Add(1, 4, "F159-1", 0, New Date(2026, 1, 5), 1, vSaldo, vSaldo - vMontos.Sum(), 0, 0, vMontos.Sum(), 0)
                     Dim vRecibo As New TRegRecibo With {.Empresa = 159, .Emp_Id = 159, .Tipo = 6, .Cliente = 1590000001, .Cobrador = 1, .Sucursal = 1, .Caja_ID = 2, .Cierre_Id = 9, .Operacion_Id = 7,
                         .Fecha = New Date(2026, 1, 5), .aplicacion = New Date(2026, 1, 5), .FechaTransaccion = New Date(2026, 1, 5), .Actualizacion = New Date(2026, 1, 5),
@@ -178,14 +178,19 @@ Public Class CxCDocumentosTests
                     Dim vRespuesta = vServicio.AplicarRecibo(Token(), vRecibo, Nothing, "1101", "Abono", 0, Nothing, 0)
                     Assert.StartsWith("ID:", vRespuesta)
                     vNumeros.Add(vRespuesta.Substring(3))
+                    ConInterfaz(TTipoInterfaz.ASIENTOS_ALEGRA,
+                        Sub()
+                            Dim vFilas = vServicio.cxc_Recibos_ListFacturas(Token(), New ParamFilter With {.Empresa = 159, .Cliente = vServicio.cxc_Clientes_ListKey(Token(), "1590000001", 159).Id}).Tables(0).Rows
+                            Assert.Equal(If(vNumeros.Count = 1, "F159-1|500", ""), String.Join(";", vFilas.Cast(Of DataRow).Select(Function(f) f("Numero") & "|" & CDbl(f("Saldo")))))
+                        End Sub)
                 Next
             End Sub)
 
-        Assert.Equal({80.0, 20.0}, vNumeros.Select(Function(n) vServicio.cxc_Recibos_ListKey(Token(), 159, 6, n).Monto).ToArray())
-        Assert.Equal(20.0, CDbl(vServicio.cxc_Recibos_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 6, .Id_String = vNumeros(1)}).Tables(0).Rows.Cast(Of DataRow).Single()("Monto")))
-        Assert.Equal("50|0|30;20|0|0", String.Join(";", vNumeros.Select(Function(n) CStr(Escalar(
+        Assert.Equal({300.0, 500.0}, vNumeros.Select(Function(n) vServicio.cxc_Recibos_ListKey(Token(), 159, 6, n).Monto).ToArray())
+        Assert.Equal(500.0, CDbl(vServicio.cxc_Recibos_List(Token(), New ParamFilter With {.Empresa = 159, .TipoDoc = 6, .Id_String = vNumeros(1)}).Tables(0).Rows.Cast(Of DataRow).Single()("Monto")))
+        Assert.Equal("200|0|100;500|0|0", String.Join(";", vNumeros.Select(Function(n) CStr(Escalar(
             "Select Cast(Recibo_FP_Efectivo As varchar(10)) + '|' + Cast(Recibo_FP_Tarjeta As varchar(10)) + '|' + Cast(Recibo_FP_Cheque As varchar(10)) From CXC_Recibo Where Emp_Id = 159 And Recibo_Id = @p0", CLng(n))))))
-        Assert.Equal(100.0, CDbl(Escalar("Select Cierre_Recibo_CxC From Caja_Cierre Where Emp_Id = 159 And Cierre_Id = 9")))
-        Assert.Equal(900.0, vServicio.CxC_Facturas_ListKey(Token(), 159, 4, "F159-1").Saldo)
+        Assert.Equal(800.0, CDbl(Escalar("Select Cierre_Recibo_CxC From Caja_Cierre Where Emp_Id = 159 And Cierre_Id = 9")))
+        Assert.Equal(0.0, vServicio.CxC_Facturas_ListKey(Token(), 159, 4, "F159-1").Saldo)
     End Sub
 End Class
