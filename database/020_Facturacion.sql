@@ -509,7 +509,7 @@ GO
 
 -- TRetiroCaja.vb:1008 (first seen in 025)
 CREATE TABLE Caja_Cierre_Retiro_Monedas (
-    Retiro_Estado varchar(255) NULL DEFAULT 'AP',
+    Retiro_Estado varchar(255) NULL,
     Deposito_id int NULL,
     Emp_id int NULL,
     Suc_id int NULL,
@@ -2944,7 +2944,7 @@ CREATE TABLE Tipo_Gasto_X_Sucursal_Acumulado (
     Emp_Id int NULL,
     TipoGasto_Id int NULL,
     Suc_Id int NULL,
-    Periodo datetime NULL,
+    Periodo varchar(6) NULL,
     TGS_Fec_Actualizacion datetime NULL
 )
 GO

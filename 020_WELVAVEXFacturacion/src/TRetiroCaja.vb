@@ -774,6 +774,7 @@ Public Class TRetiroCaja
                 .Into("Moneda_id", New TValue(dr.Item("Moneda_id")))
                 .Into("Moneda_Monto", New TValue(dr.Item("Moneda_Monto")))
                 .Into("Moneda_Cambio", New TValue(dr.Item("Moneda_Cambio")))
+                .Into("Retiro_Estado", New TValue(_Cols.Retiro_Estado))
             End With
 
             If Not Iqr.Execute Then

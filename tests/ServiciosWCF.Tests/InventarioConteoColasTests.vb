@@ -137,7 +137,8 @@ Public Class InventarioConteoColasTests
     End Sub
 
     ' Deposits: a till's withdrawal of 100 in a foreign currency at 36.5 is listed among the applied ones of that
-    ' currency at 3650, and once deposited (3650 in the currency's total) it is no longer listed.
+    ' currency at 3650, and once deposited (3650 in the currency's total) it is no longer listed. An expense withdrawal
+    ' (type D, stored DE) of the same currency is never listed.
     <Fact>
     Public Sub Deposito_RetiroEnMonedaExtranjeraListadoYDepositado()
         Dim vLlave = Token()
@@ -152,11 +153,16 @@ Public Class InventarioConteoColasTests
         vMonedas.Rows.Add(vMoneda, 100.0, 36.5)
         vRetiro.Detalle.Tables.Add("Tarjetas") : vRetiro.Detalle.Tables.Add("Cheques")
         Assert.Equal("ID:1", New WCFFacturacion().OperacionCaja_Retiro(vLlave, vRetiro))
+        Assert.Equal("", New WCFCatalogoAux3().Tipo_Gasto_X_Sucursal_Acumulado_Insert(vLlave, New TRegTipoGastoXSucursalAcumulado With {
+            .Emp_id = vEmp, .Suc_Id = 1, .TipoGasto_Id = 1, .Periodo = Format(Now, "yyyyMM"), .MontoMaximo = 5000, .Fec_Actualizacion = Now}))
+        vRetiro.Retiro_id = 2 : vRetiro.Retiro_Tipo = "D" : vRetiro.TipoGasto_id = 1
+        Assert.Equal("ID:2", New WCFFacturacion().OperacionCaja_Retiro(vLlave, vRetiro))
 
         Dim vServicio As New WCFInventarioAux()
         Dim vFiltro As New ParamFilter With {.Empresa = vEmp, .Sucursal = 1, .Moneda = vMoneda}
         Dim vRetiros = vServicio.Deposito_Retiros_Aplicados(vLlave, vFiltro).Datos.Tables("RetirosAplicados")
-        Assert.Equal(3650.0, CDbl(Assert.Single(vRetiros.Rows.Cast(Of Data.DataRow))("Moneda_Monto")))
+        Dim vListado = Assert.Single(vRetiros.Rows.Cast(Of Data.DataRow))
+        Assert.Equal("1 AP 3650", vListado("Retiro_id") & " " & vListado("Retiro_Estado") & " " & vListado("Moneda_Monto"))
         Dim vDeposito As New TRegDepositoRetiro
         vDeposito.Initialize()
         vDeposito.Emp_Id = vEmp : vDeposito.Suc_Id = 1 : vDeposito.Deposito_Fecha = Today : vDeposito.Usuario_id = 1 : vDeposito.Moneda_id = vMoneda
