@@ -2940,7 +2940,7 @@ GO
 -- TRetiroCaja.vb:347
 CREATE TABLE Tipo_Gasto_X_Sucursal_Acumulado (
     TGS_MontoMaximo float NULL,
-    TGS_MontoAcumulado int NULL,
+    TGS_MontoAcumulado float NULL,
     Emp_Id int NULL,
     TipoGasto_Id int NULL,
     Suc_Id int NULL,
