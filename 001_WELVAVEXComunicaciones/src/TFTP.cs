@@ -182,7 +182,9 @@ namespace WELVAVEX.Comunicaciones
                 FtpWebRequest request = (FtpWebRequest)WebRequest.Create(pUrl + "/" + pNombreArchivo);
                 request.Credentials = new NetworkCredential(pUsuario, pContrasena);
                 request.Method = WebRequestMethods.Ftp.GetFileSize;
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                using (FtpWebResponse response = (FtpWebResponse)request.GetResponse())
+                {
+                }
             }
             catch (WebException ex)
             {
@@ -216,7 +218,9 @@ namespace WELVAVEX.Comunicaciones
                 FtpWebRequest request = (FtpWebRequest)WebRequest.Create(pUrl + "/" + pNombreCarpeta);
                 request.Credentials = new NetworkCredential(pUsuario, pContrasena);
                 request.Method = WebRequestMethods.Ftp.ListDirectory;
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                using (FtpWebResponse response = (FtpWebResponse)request.GetResponse())
+                {
+                }
             }
             catch (WebException ex)
             {
