@@ -53,6 +53,7 @@ namespace WELVAVEX.AccesoTablas
             Tipo = 0;
             Fecha = new DateTime(1900, 1, 1);
             Descripcion = "";
+            Detalle = new List<TRegAsientoDetalle>();
         }
     }
 }
