@@ -190,6 +190,7 @@ namespace WELVAVEX.Seguridad
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(DtsQuery.Data);
+                        ColsList.Clear();
                         Record_Load_List();
                         return true;
                     }
@@ -262,6 +263,10 @@ namespace WELVAVEX.Seguridad
                 {
                     // The procedure's result is kept in _Data under the name "Consecutivo".
                     DtsIns.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(DtsIns.Data);
                     Result = (int)DtsIns.Data.Rows[0].Field<int>(0);
                 }
