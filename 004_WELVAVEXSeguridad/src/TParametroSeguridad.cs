@@ -234,6 +234,7 @@ namespace WELVAVEX.Seguridad
 
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow item in _Data.Tables[0].Rows)
             {
                 TRegParametroSeguridad registro = new TRegParametroSeguridad();
@@ -286,6 +287,8 @@ namespace WELVAVEX.Seguridad
                 if (DtsIns.Execute())
                 {
                     DtsIns.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(DtsIns.Data);
                     Result = (int)DtsIns.Data.Rows[0].Field<int>(0);
                 }
