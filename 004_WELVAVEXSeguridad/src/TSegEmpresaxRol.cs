@@ -211,6 +211,7 @@ namespace WELVAVEX.Seguridad
 
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow item in _Data.Tables[0].Rows)
             {
                 TRegSegEmpresaxRol registro = new TRegSegEmpresaxRol();
