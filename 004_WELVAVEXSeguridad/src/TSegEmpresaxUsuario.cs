@@ -242,8 +242,9 @@ namespace WELVAVEX.Seguridad
                         base._Eof = false;
                         this.Clear();
                         base._Data.Tables.Add(mConsulta.Data);
-                        // Rows are appended to ColsList without clearing it first, so calling
-                        // Listar twice on the same instance accumulates results.
+                        // ColsList is emptied first, so each call to Listar holds only its own
+                        // results.
+                        this.ColsList.Clear();
                         Record_Load_List();
                         return true;
                     }
