@@ -204,7 +204,8 @@ namespace WELVAVEX.Seguridad
                         base._Eof = false;
                         this.Clear();
                         base._Data.Tables.Add(mConsulta.Data);
-                        // ColsList is not cleared here, so results from repeated calls pile up.
+                        // ColsList is cleared here, so results from earlier calls do not remain.
+                        this.ColsList.Clear();
                         Record_Load_List();
                         return true;
                     }
