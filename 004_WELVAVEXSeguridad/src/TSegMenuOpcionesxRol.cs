@@ -249,14 +249,14 @@ namespace WELVAVEX.Seguridad
 
         private void Record_Load_List()
         {
+            this.ColsList.Clear();
             foreach (DataRow row in this._Data.Tables[0].Rows)
             {
                 // This new instance is discarded, because Record_Col returns a fresh object of its
                 // own.
                 TRegSegMenuOpcionesxRol TRows = new TRegSegMenuOpcionesxRol();
                 TRows = this.Record_Col(row);
-                // Rows are appended without clearing ColsList, so repeated Listar calls on one
-                // instance accumulate entries from earlier calls.
+                // ColsList is emptied before the loop, so it holds only the rows of this call.
                 this.ColsList.Add(TRows);
             }
         }
@@ -300,8 +300,12 @@ namespace WELVAVEX.Seguridad
                 if (pvSp.Execute())
                 {
                     pvSp.Data.TableName = "Consecutivo";
-                    // The result table is added to the shared data set and never removed, and
-                    // ListKey and Listar call Clear before adding their own results.
+                    // The result table replaces any earlier one of the same name in the shared data
+                    // set, and ListKey and Listar call Clear before adding their own results.
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                    {
+                        this._Data.Tables.Remove("Consecutivo");
+                    }
                     this._Data.Tables.Add(pvSp.Data);
                     // Reads the first column of the first row as int; an empty result set throws
                     // here and the catch returns -1, so -1 always means failure.
