@@ -422,8 +422,9 @@ namespace WELVAVEX.Seguridad
 
 		void Record_Load_List()
 		{
-			// Rows are appended to the existing ColsList, which is not emptied here, so repeated
-			// list calls keep adding to it.
+			// ColsList is replaced with a new list before the rows are appended, so each list
+			// call holds only its own rows.
+			ColsList = new List<TRegSegMenuOpcionesxUsuario>();
 			foreach (System.Data.DataRow Itm in _Data.Tables[0].Rows)
 			{
 				TRegSegMenuOpcionesxUsuario ObjCol = new TRegSegMenuOpcionesxUsuario();
@@ -473,6 +474,8 @@ namespace WELVAVEX.Seguridad
                     // The result is added to _Data under its own name, next to any table already
                     // loaded there.
                     Qy.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(Qy.Data);
                     // The number is taken from the first column of the first row of the
                     // procedure's result; an empty result makes Rows[0] throw and the method
