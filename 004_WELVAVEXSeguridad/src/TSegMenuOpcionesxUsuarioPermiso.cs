@@ -37,8 +37,9 @@ namespace WELVAVEX.Seguridad
                 Sql.SetValue("Opcion_Fec_Autoriza", new TGetDate());
                 Sql.SetValue("Opcion_Estado", new TValue(Cols.Opcion_Estado));
                 Sql.SetValue("Opcion_Fec_Actualiza", new TGetDate());
-                // The row is matched on menu, option, user and document key only. Modulo_Id is not
-                // part of the filter, so every row sharing these four values is updated.
+                // The row is matched on module, menu, option, user and document key. Modulo_Id is
+                // part of the filter, so only rows of the same module sharing these values are updated.
+                Sql.Where(new TField("Modulo_Id"), OperadoresFiltros.Igual, new TValue(Cols.Modulo_Id));
                 Sql.Where(new TField("Menu_Id"), OperadoresFiltros.Igual, new TValue(Cols.Menu_Id));
                 Sql.Where(new TField("Opcion_Id"), OperadoresFiltros.Igual, new TValue(Cols.Opcion_Id));
                 Sql.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
@@ -443,9 +444,11 @@ namespace WELVAVEX.Seguridad
                 Sql.SpName = "PL_Consecutivo";
                 if (Sql.Execute())
                 {
-                    // The result table is renamed and kept in _Data, added after any tables
-                    // already there.
+                    // The result table is renamed and kept in _Data, replacing an earlier
+                    // "Consecutivo" table and added after any other tables already there.
                     Sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(Sql.Data);
                     _Id = Sql.Data.Rows[0].Field<int>(0);
                 }
