@@ -447,8 +447,10 @@ namespace WELVAVEX.Seguridad
                 if (vSp.Execute())
                 {
                     // The result table is renamed and kept in _Data next to any previously loaded
-                    // data, without clearing first.
+                    // data, without clearing first. An earlier Consecutivo table is replaced.
                     vSp.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(vSp.Data);
                     // The number is taken from the first column of the first row. If the procedure
                     // returns no rows, Rows[0] throws, and the catch turns that into -1.
