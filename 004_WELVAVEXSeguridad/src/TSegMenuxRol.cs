@@ -254,6 +254,8 @@ namespace WELVAVEX.Seguridad
                 if (varTSp.Execute())
                 {
                     varTSp.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(varTSp.Data);
                     // Reads column 0 of the first row as int. An empty result throws here, and the
                     // catch then turns it into -1.
