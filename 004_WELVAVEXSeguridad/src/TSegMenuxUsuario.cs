@@ -324,7 +324,8 @@ namespace WELVAVEX.Seguridad
         }
 
         /// <summary>
-        /// Returns -1 on failure. The consecutive-number table stays in _Data until the next Clear.
+        /// Returns -1 on failure. The consecutive-number table stays in _Data until the next Clear
+        /// or the next successful call, which replaces it.
         /// </summary>
         public int Next_Identity()
         {
@@ -338,6 +339,7 @@ namespace WELVAVEX.Seguridad
                 if (varTSp.Execute())
                 {
                     varTSp.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo")) _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(varTSp.Data);
                     id = varTSp.Data.Rows[0].Field<int>(0);
                 }
