@@ -73,9 +73,9 @@ namespace WELVAVEX.Seguridad
                     // Clear runs before the new table is added so that Record_Load_List reads the
                     // fresh result from _Data.Tables[0].
                     Clear();
+                    ColsList.Clear();
                     _Data.Tables.Add(QBusqueda.Data);
-                    // Record_Load_List appends to ColsList, and Clear is not shown to empty
-                    // ColsList, so repeated calls may build up rows.
+                    // Record_Load_List appends to ColsList, so ColsList is emptied first.
                     Record_Load_List();
                     return true;
                 }
@@ -130,14 +130,13 @@ namespace WELVAVEX.Seguridad
                         Registro.ID = Fila.Field<int>("PerfilAcceso_ID");
                         Registro.Descripcion = Fila.Field<string>("PerfilAcceso_Descripcion");
                         // Field<T> with a value type throws on a database NULL, so each of these
-                        // columns must hold a value. A profile that has never been modified must
-                        // still have Usuario_Modifica and the modify date filled, or loading it
-                        // throws.
+                        // columns must hold a value. A profile that has never been modified has
+                        // no modify user or date, so those are read as nullable and default.
                         Registro.Activo = Fila.Field<bool>("PerfilAcceso_Activo");
                         Registro.UsuarioCrea = Fila.Field<int>("Usuario_Crea");
                         Registro.FechaCrea = Fila.Field<DateTime>("PerfilAcceso_Fecha_Crea");
-                        Registro.UsuarioModifica = Fila.Field<int>("Usuario_Modifica");
-                        Registro.FechaModifica = Fila.Field<DateTime>("PerfilAcceso_Fecha_Modifica");
+                        Registro.UsuarioModifica = Fila.Field<int?>("Usuario_Modifica").GetValueOrDefault();
+                        Registro.FechaModifica = Fila.Field<DateTime?>("PerfilAcceso_Fecha_Modifica").GetValueOrDefault();
                         Lista.Add(Registro);
                     }
                 }
@@ -354,8 +353,8 @@ namespace WELVAVEX.Seguridad
             Cols.Activo = pItem.Field<bool>("PerfilAcceso_Activo");
             Cols.UsuarioCrea = pItem.Field<int>("Usuario_Crea");
             Cols.FechaCrea = pItem.Field<DateTime>("PerfilAcceso_Fecha_Crea");
-            Cols.UsuarioModifica = pItem.Field<int>("Usuario_Modifica");
-            Cols.FechaModifica = pItem.Field<DateTime>("PerfilAcceso_Fecha_Modifica");
+            Cols.UsuarioModifica = pItem.Field<int?>("Usuario_Modifica").GetValueOrDefault();
+            Cols.FechaModifica = pItem.Field<DateTime?>("PerfilAcceso_Fecha_Modifica").GetValueOrDefault();
             return Cols;
         }
 
