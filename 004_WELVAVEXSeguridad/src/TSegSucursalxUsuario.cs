@@ -288,6 +288,7 @@ namespace WELVAVEX.Seguridad
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow _Row in _Data.Tables[0].Rows)
             {
                 TRegSegSucursalxUsuario Rg = new TRegSegSucursalxUsuario();
