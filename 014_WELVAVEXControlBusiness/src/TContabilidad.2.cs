@@ -480,6 +480,7 @@ namespace WELVAVEX.ControlBusiness
 		                    {
                                 var item = new TRegMsjError { Campo1 = regEmpresas.Nombre, Campo2 = pCual, Campo3 = "No se encuentra cerrado" };
                                 pErrores.Add(item);
+                                result = false;
 		                    }
 	                        // Once a type fails, result stays false, so later types cannot turn
 	                        // the result back to true.
