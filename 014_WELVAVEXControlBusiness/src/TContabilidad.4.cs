@@ -140,12 +140,11 @@ namespace WELVAVEX.ControlBusiness
                 // the Padres field.
                 _Cuenta = TUtilidades.ObtenerCuentaPadre(pCuentaHija.Cuenta);
                 _Catalogo = new WELVAVEX.Contabilidad.TCatalogo(_Transaccion.Conexion);
-                _Catalogo.Cols = pCuentaHija;
+                _Catalogo.Cols = new TRegCatalogo();
                 _Catalogo.Cols.Empresa = pEmpresa;
                 _Catalogo.Cols.Cuenta = _Cuenta;
-                // This reuses pCuentaHija as the Cols record and overwrites its Cuenta with the
-                // parent code before the lookup. Later reads of pCuentaHija in this method see
-                // whatever ListKeyCuenta leaves there.
+                // The lookup uses its own record, so pCuentaHija keeps the child's values
+                // for the rest of this method and for the caller.
                 bool existeCatalogoHija = _Catalogo.ListKeyCuenta();
             
                 if (existeCatalogoHija)
@@ -236,7 +235,7 @@ namespace WELVAVEX.ControlBusiness
                         _DetalleAsiento = new WELVAVEX.Contabilidad.TDetalleAsiento(_Transaccion.Conexion);
                         _DetalleAsiento.Cols.Asiento = _EncabezadoAsiento.Cols.id;
                         _DetalleAsiento.Cols.Linea = 2;
-                        _DetalleAsiento.Cols.Cuenta = pCuentaHija.ID;
+                        _DetalleAsiento.Cols.Cuenta = regCatalogoHija.ID;
                         _DetalleAsiento.Cols.Fecha = _Fecha;
                         _DetalleAsiento.Cols.Documento = "";
                         _DetalleAsiento.Cols.Referencia = pCuentaHija.Nombre;
