@@ -200,8 +200,8 @@ namespace WELVAVEX.ControlBusiness
         /// Reports whether the account is restricted for the user. It is restricted if a
         /// restriction row with a positive Cuenta exists for this company, user and account, or if
         /// pCuenta appears among the children that ListarHijosCuenta returns for pCuenta_Codigo.
-        /// The answer is false when the connection is invalid or any step throws, so callers cannot
-        /// tell an error from "not restricted".
+        /// The answer is false when the connection is invalid, so callers cannot tell that case from
+        /// "not restricted". If any step throws, the error is logged and the answer is true.
         /// </summary>
         public bool CatalogoRestriccionFAS_EsRestringida(string pConexion, int pEmpresa, Int16 pUsuario_Id, int pCuenta, string pCuenta_Codigo)
         {
@@ -246,9 +246,10 @@ namespace WELVAVEX.ControlBusiness
                 }
                 return pResultado;
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-                return pResultado;
+                Mensajes.Metodos.Save_Msg(this, ex.Message, "CatalogoRestriccionFAS_EsRestringida ");
+                return true;
             }
         }
         #endregion
