@@ -534,7 +534,10 @@ namespace WELVAVEX.ControlBusiness
                     _MesesCerrados.Cols.Usuario = pUsuario;
                     _MesesCerrados.Cols.Fecha_Cierre = System.DateTime.Now;
                     _MesesCerrados.Cols.Ultima_Modificacion = System.DateTime.Now;
-                    _MesesCerrados.Guardar();
+                    if (!_MesesCerrados.Guardar())
+                    {
+                        throw new Exception(_MesesCerrados.MsgError);
+                    }
                     // The working period moves forward by one month and always lands on day 1;
                     // December rolls over to January of the next year.
                     if (lEmpresa.Periodo.Month == 12)
