@@ -194,7 +194,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_EncaPlantillas.Modificar()) 
                     {
                         _Transaccion.RollBack();
-                        vMsg = _EncaPlantillas.MsgError;
+                        return vMsg = _EncaPlantillas.MsgError;
                     }
                     else 
                     {
@@ -217,7 +217,7 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    vMsg = "Conexión inválida";
+                    return vMsg = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -248,7 +248,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_EncaPlantillas.ModificarFechaAct())
                     {
                         _Transaccion.RollBack();
-                        vMsg = _EncaPlantillas.MsgError;
+                        return vMsg = _EncaPlantillas.MsgError;
                     }
                     else
                     {
@@ -258,7 +258,7 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    vMsg = "Conexión inválida";
+                    return vMsg = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -300,6 +300,11 @@ namespace WELVAVEX.ControlBusiness
                     // The ListKey result is not checked here; only the ExportarSAP flag read from
                     // it decides whether interface records are produced at all.
                     _DatosGral.ListKey();
+                    _Asiento.Cols.Empresa = pEmpresa;
+                    _Asiento.Cols.TipoPlanilla = pTipoPlanilla;
+                    _Asiento.Cols.NumNomina = pNumNomina;
+                    _Asiento.Cols.Mes = pMes;
+                    _Asiento.Cols.Ano = pAno;
                     // When export is off, the whole block is skipped and the method only sets the
                     // entry's state below.
                     if (_DatosGral.Cols.ExportarSAP)
