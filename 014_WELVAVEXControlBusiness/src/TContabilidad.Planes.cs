@@ -941,7 +941,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_EncaPlantillas.Guardar())
                     {
                         _Transaccion.RollBack();
-                        retVal = _EncaPlantillas.MsgError;
+                        return retVal = _EncaPlantillas.MsgError;
                     }
                     else
                     {
@@ -962,11 +962,11 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    retVal = "Conexión inválida";
+                    return retVal = "Conexión inválida";
                 }
 
-                // Commit also runs after the rollback paths of this method, because those paths
-                // set retVal and fall through instead of returning. The caller still gets the
+                // Commit runs only on the success path, because the rollback paths of this method
+                // return at once instead of falling through. The caller still gets the
                 // message held in retVal.
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
