@@ -541,9 +541,10 @@ namespace WELVAVEX.ControlBusiness
                                 throw new Exception(_DetalleAsiento.MsgError);
                             }
 
-                            // The header is restored from the snapshot so that only the new number
-                            // and the modifying user are added to the stored values.
+                            // The header is restored from the snapshot so that only the new date,
+                            // the new number and the modifying user are added to the stored values.
                             _EncabezadoAsiento.Cols = (TRegEncabezadoAsiento)encabezado.Clone();
+                            _EncabezadoAsiento.Cols.Fecha = pAsiento.Fecha;
                             _EncabezadoAsiento.Cols.Numero = Numero;
                             _EncabezadoAsiento.Cols.Usuario_Modifica = pAsiento.Usuario_Modifica;
 
@@ -640,7 +641,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_EncabezadoAsiento.Guardar())
                     {
                         _Transaccion.RollBack();
-                        retorno = _EncabezadoAsiento.MsgError;
+                        return retorno = _EncabezadoAsiento.MsgError;
                     }
                     else
                     {
@@ -655,7 +656,7 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    retorno = "Conexión inválida";
+                    return retorno = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
