@@ -315,7 +315,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Empresas.Guardar(pEmpresas))
                     {
                         _Transaccion.RollBack();
-                        msg = _Empresas.MsgError;
+                        return msg = _Empresas.MsgError;
                     }
 
                     TRegEmpresas regEmpresa = new TRegEmpresas();
@@ -381,7 +381,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Empresas.Modificar(pEmpresas))
                     {
                         _Transaccion.RollBack();
-                        msg = _Empresas.MsgError;
+                        return msg = _Empresas.MsgError;
                     }
 
                     // Connection parameters for the company are deleted and then saved again from
