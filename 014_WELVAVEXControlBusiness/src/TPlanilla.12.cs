@@ -104,10 +104,13 @@ namespace WELVAVEX.ControlBusiness
                                 _Empleado.cols.SalHora = xSalHora;
                                 _Empleado.cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;
                                 _Empleado.cols.Salario_Base_Extranjera = xSalario_Extranjera;
-                                // The results of ActualizarSalario, EliminarEmpleadoNumeroAP and
-                                // Anular in this branch are not checked, so a failure in any of
-                                // them still returns "" to the caller.
-                                _Empleado.ActualizarSalario();
+                                // The result of EliminarEmpleadoNumeroAP in this branch is not
+                                // checked, so a failure there still returns "" to the caller.
+                                if (!_Empleado.ActualizarSalario())
+                                {
+                                    xReturn = _Empleado.MsgError;
+                                    break;
+                                }
                                 //Si es retroactivo
                                 if (_Aumentos.Cols.Tipo.Trim().ToUpper() == "R")
                                 {
@@ -118,7 +121,10 @@ namespace WELVAVEX.ControlBusiness
                                     _AumentosRetroActivo.EliminarEmpleadoNumeroAP();
                                 }
                                 //Se anula la accion de personal
-                                _AccionPersonal.Anular();
+                                if (!_AccionPersonal.Anular())
+                                {
+                                    xReturn = _AccionPersonal.MsgError;
+                                }
                             }
                             else 
                             {
@@ -136,8 +142,8 @@ namespace WELVAVEX.ControlBusiness
                     }
                     break;
                 // A position change is reverted by restoring PuestoAnterior from the change
-                // record; as in the raise case, the ActualizarPuesto and Anular results are not
-                // checked.
+                // record; a failure of ActualizarPuesto or Anular is returned as the error
+                // message.
                 case "OC":
                     //La AP es de Cambio Puestos
                     _CambioPuestos = new WELVAVEX.RH.TCambioPuestos(pTransaccion.Conexion);
@@ -157,9 +163,16 @@ namespace WELVAVEX.ControlBusiness
                             // runs.
                             _Empleado.cols.Puesto = _CambioPuestos.Cols.PuestoAnterior;
                             _Empleado.cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;
-                            _Empleado.ActualizarPuesto();
+                            if (!_Empleado.ActualizarPuesto())
+                            {
+                                xReturn = _Empleado.MsgError;
+                                break;
+                            }
                             //Se anula la accion de personal
-                            _AccionPersonal.Anular();
+                            if (!_AccionPersonal.Anular())
+                            {
+                                xReturn = _AccionPersonal.MsgError;
+                            }
                         }
                         else
                         {
@@ -184,7 +197,7 @@ namespace WELVAVEX.ControlBusiness
                     }
                     break;
                 // The permit row is set to "N" first and the action is cancelled only if that
-                // succeeds; the Anular result itself is not checked.
+                // succeeds; a failure of Anular is returned as the error message.
                 case "PE":
                     //La AP es de Permiso
                     _Permisos = new WELVAVEX.RH.TPermisos(pTransaccion.Conexion);
@@ -195,7 +208,10 @@ namespace WELVAVEX.ControlBusiness
                     _Permisos.Cols.Usuario_Modifica = pAccionPersonal.Usuario_Modifica;
                     if (_Permisos.ActualizarEstado())
                     {
-                        _AccionPersonal.Anular();
+                        if (!_AccionPersonal.Anular())
+                        {
+                            xReturn = _AccionPersonal.MsgError;
+                        }
                     }
                     else
                     {
