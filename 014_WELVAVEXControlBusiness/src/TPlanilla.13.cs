@@ -944,14 +944,14 @@ namespace WELVAVEX.ControlBusiness
             try
             {
                 _JornadaConst = new WELVAVEX.Planillas.TJornadaConst();
-                if (_TipoJornadaConst.Listar())
+                if (_JornadaConst.Listar())
                 {
                     vresult = _JornadaConst.ColsList;
                 }
                 else
                 {
                     TRegJornadaConst vregIngDedTipoJor = new TRegJornadaConst();
-                    vregIngDedTipoJor.MsgError = _TipoJornadaConst.MsgError;
+                    vregIngDedTipoJor.MsgError = _JornadaConst.MsgError;
                     vresult.Add(vregIngDedTipoJor);
                 }
                 return vresult;
