@@ -442,6 +442,8 @@ namespace WELVAVEX.ControlBusiness
                 if (this.ValidarConexion(pConexion))
                 {
                     _Empleado = new WELVAVEX.Planillas.TEmpleado(this._Transaccion.Conexion);
+                    this._Empleado.cols.Empresa = pEmpleado.Empresa;
+                    this._Empleado.cols.Empleado = pEmpleado.Empleado;
                     this._Empleado.cols.SalDia = pEmpleado.SalDia;
                     this._Empleado.cols.SalHora = pEmpleado.SalHora;
                     this._Empleado.cols.Usuario_Modifica = pEmpleado.Usuario_Modifica;
@@ -451,13 +453,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Empleado.Modificar_TipoJornadaMontos())
                     {
                         this._Transaccion.RollBack();
-                        Resultado = _Empleado.MsgError;           // Retornar el mensaje de error
+                        return Resultado = _Empleado.MsgError;           // Retornar el mensaje de error
                     }
                 }
                 else
                 {
                     this._Transaccion.RollBack();
-                    Resultado = "Conexión inválida";
+                    return Resultado = "Conexión inválida";
                 }
                 this._Transaccion.Commit();
                 this._Transaccion.Conexion.Close();
