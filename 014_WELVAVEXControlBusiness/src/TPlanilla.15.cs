@@ -247,11 +247,13 @@ namespace WELVAVEX.ControlBusiness
                 _Transaccion.Conexion.Close();
                 return pSalario;
             }
-            catch (Exception)
+            catch (Exception e)
             {
                 _Transaccion.RollBack();
-                // Exceptions are not logged here, unlike the other methods. The caller only sees
+                // Exceptions are logged here, as in the other methods. The caller only sees
                 // decimal.Zero.
+                //Agregar el mensaje a la tabla
+                Metodos.Save_Msg(this, e.Message, "Empleado_Consultar_Salario ");
                 return decimal.Zero;
             }
         }
