@@ -665,13 +665,12 @@ namespace WELVAVEX.ControlBusiness
                     _SalarioActual = new TSalarioActual(_Transaccion.Conexion);
                     _SalarioActual.Cols.Empresa = Empresa;
                     _SalarioActual.Cols.Empleado = Empleado;
-                    // A failure here rolls back but does not return, so execution continues on to
-                    // the employee status change and then to Commit, with the error message kept
-                    // in result.
+                    // A failure here rolls back and returns the error message, so neither the
+                    // employee status change nor Commit runs.
                     if (!_SalarioActual.EliminarEmpleado())
                     {
                         _Transaccion.RollBack();
-                        result = _SalarioActual.MsgError;
+                        return result = _SalarioActual.MsgError;
                     }
                     
                     // Runs in the same transaction as the salary deletion, so the employee's
