@@ -30,7 +30,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!_HorarioMarcasAsignacion.ProcesarAsignacion())
                     {
                         _Transaccion.RollBack();
-                        vMsg = _HorarioMarcasAsignacion.MsgError;
+                        return vMsg = _HorarioMarcasAsignacion.MsgError;
                     }
                     
 
