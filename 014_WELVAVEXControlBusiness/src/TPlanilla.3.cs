@@ -644,10 +644,12 @@ namespace WELVAVEX.ControlBusiness
 
                         // Para obtener los datos del empleado
                         loEmpleado.ConsultaEmpleado("", loAutogestion.cols.Empresa, loAutogestion.cols.Empleado);
+                        WELVAVEX.Planillas.TEmpleado loEmpleadoJefe = new Planillas.TEmpleado(_Transaccion.Conexion);
+                        loEmpleadoJefe.ConsultaEmpleado("", loAutogestion.cols.Empresa, loEmpleado.cols.ReportarA);
 
-                        email.InsertColaCorreos(loAutogestion.cols.Empresa, pGestion_id, loEmpleado.cols.email, "",
-                        EnumCorreoEstructura.INFORMAR_SOLICITUD_RRHH,
-                        EnumCorreoEstructura.INFORMAR_SOLICITUD_RRHH_ADJUNTO,
+                        email.InsertColaCorreos(loAutogestion.cols.Empresa, pGestion_id, loEmpleadoJefe.cols.email, "",
+                        EnumCorreoEstructura.INFORMAR_SOLICITUD,
+                        EnumCorreoEstructura.INFORMAR_SOLICITUD_ADJUNTO,
                         EnumTipoCola.ACCION_AUTOGESTION, ""
                         );
                     }
