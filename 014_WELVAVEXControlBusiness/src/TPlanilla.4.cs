@@ -519,6 +519,7 @@ namespace WELVAVEX.ControlBusiness
                     Metodos.Save_Msg(this, Ex.Message, "Autogestion_Aprobar");
                 }
             }
+            _Transaccion.Conexion.Close();
             return Mensaje;
         }
 
