@@ -620,11 +620,15 @@ namespace WELVAVEX.ControlBusiness
                     _IngDedTemporales = new TIngDedTemporales(_Transaccion.Conexion);
                     //cargar datos de la tabla
                     TRegParametrosPlanilla _RowParam = new TRegParametrosPlanilla();
-                    // The hour-type pay item codes come from the company's payroll parameters. The
-                    // result of ListKey is not checked, so if no row is found, whatever Cols holds
-                    // afterwards is used as the codes.
+                    // The hour-type pay item codes come from the company's payroll parameters. If
+                    // no row is found when hours are to be posted, the whole batch is rolled back
+                    // and an error is returned.
                     _ParametrosPlanilla.Cols.Empresa = pEmpresa;
-                    _ParametrosPlanilla.ListKey();
+                    if (!_ParametrosPlanilla.ListKey() && pAccion == "APPL")
+                    {
+                        _Transaccion.RollBack();
+                        return result = string.IsNullOrEmpty(_ParametrosPlanilla.MsgError) ? "No hay parámetros de planilla" : _ParametrosPlanilla.MsgError;
+                    }
                     _RowParam = _ParametrosPlanilla.Cols;
 
                     foreach (TRegControlEntradasEncabezado pControl in pControlEntradasEncabezado)
