@@ -448,9 +448,28 @@ namespace WELVAVEX.ControlBusiness
         /// </summary>
         public TRegCorporacion Corporacion_Consulta(string pConexion, TRegCorporacion pCorporacion)
         {
-            _Corporacion = new TCorporacion(_Transaccion.Conexion);
-            List<TRegCorporacion> lCorporacion = _Corporacion.Listar(pCorporacion);
-            return lCorporacion.FirstOrDefault();
+            TRegCorporacion _Result = null;
+            try
+            {
+                if (ValidarConexion(pConexion))
+                {
+                    _Corporacion = new TCorporacion(_Transaccion.Conexion);
+                    List<TRegCorporacion> lCorporacion = _Corporacion.Listar(pCorporacion);
+                    _Result = lCorporacion.FirstOrDefault();
+                }
+                else
+                {
+                    _Result = new TRegCorporacion { MsgError = "Conexión inválida" };
+                }
+                _Transaccion.Conexion.Close();
+                return _Result;
+            }
+            catch (Exception ex)
+            {
+                _Result = new TRegCorporacion { MsgError = ex.Message };
+                Metodos.Save_Msg(this, ex.Message, "Corporacion_Consulta ");
+                return _Result;
+            }
         }
         /// <summary>
         /// On an invalid connection or an exception, the list gains one record whose MsgError holds
