@@ -286,9 +286,9 @@ namespace WELVAVEX.ControlBusiness
                             _Audit.Cols.TableName = "DEDUCC_NO_APLICA";
                             _Audit.Cols.PrimaryKeyField = "Empresa|Empleado|Deduccion|Tipo|TipoPlanilla|NumNomina";
                             // The key values are joined with "|" in the order written here. For
-                            // example, Empresa 1, Empleado 25, Tipo "A", IngresoDeduccion 3,
-                            // TipoPlanilla 2 and NumNomina 7 give "1|25|A|3|2|7".
-                            _Audit.Cols.PrimaryKeyValue = Reg.Empresa.ToString() + "|" + Reg.Empleado.ToString() + "|" + Reg.Tipo + "|" + Reg.IngresoDeduccion.ToString() + "|" + Reg.TipoPlanilla.ToString() + "|" + Reg.NumNomina.ToString();
+                            // example, Empresa 1, Empleado 25, IngresoDeduccion 3, Tipo "A",
+                            // TipoPlanilla 2 and NumNomina 7 give "1|25|3|A|2|7".
+                            _Audit.Cols.PrimaryKeyValue = Reg.Empresa.ToString() + "|" + Reg.Empleado.ToString() + "|" + Reg.IngresoDeduccion.ToString() + "|" + Reg.Tipo + "|" + Reg.TipoPlanilla.ToString() + "|" + Reg.NumNomina.ToString();
                             _Audit.Cols.FieldName = "Abono";
                             // The old value is the balance before this payment, read from the
                             // record the caller passed in, not from the database.
