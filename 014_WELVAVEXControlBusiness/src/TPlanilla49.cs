@@ -96,7 +96,7 @@ namespace WELVAVEX.ControlBusiness
                 if (ValidarConexion(pConexion))
                 {
                     _TipoPlanilla = new WELVAVEX.Planillas.TTipoPlanilla(_Transaccion.Conexion);
-                    _TipoPlanilla.Cols.Empleado = pTipoPlanilla.Empresa;
+                    _TipoPlanilla.Cols.Empresa = pTipoPlanilla.Empresa;
                     _TipoPlanilla.Cols.TipoPlanilla = pTipoPlanilla.TipoPlanilla;
                     // The process year and month both come from FechaDesde. A FechaDesde in March
                     // gives MesProceso 3, whatever month FechaHasta falls in.
