@@ -467,7 +467,6 @@ namespace WELVAVEX.ControlBusiness
                         _Err_Aguinaldo.MsgError                                  = _Aguinaldo.MsgError;
 
                         _ListaAguinaldo.Add(_Err_Aguinaldo);
-                        _ListaAguinaldo                                          = null;
                     }
                 }
                 else
@@ -549,7 +548,6 @@ namespace WELVAVEX.ControlBusiness
                         _Err_Salario.MsgError                               = _Salario.MsgError;
 
                         _ListaSalario.Add(_Err_Salario);
-                        _ListaSalario                                       = null;
                     }
                 }
                 else
