@@ -425,7 +425,7 @@ namespace WELVAVEX.ControlBusiness
                     if (!lAccPer.Guardar())
                     {
                         _Transaccion.RollBack();
-                        vMensaje = lAccPer.MsgError;
+                        return vMensaje = lAccPer.MsgError;
                     }
                     else
                     {
@@ -436,7 +436,7 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    vMensaje = "Conexión inválida";
+                    return vMensaje = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -543,13 +543,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!lAccPer.Eliminar())
                     {
                         _Transaccion.RollBack();
-                        vMensaje = lAccPer.MsgError;
+                        return vMensaje = lAccPer.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    vMensaje = "Conexión inválida";
+                    return vMensaje = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -733,6 +733,10 @@ namespace WELVAVEX.ControlBusiness
                             vMensaje = _AccionPeriodicoDetalle.MsgError;
                         }
                     }
+                }
+                else
+                {
+                    vMensaje = _AccionPeriodicoEncabezado.MsgError;
                 }
             }
             else
