@@ -196,10 +196,13 @@ namespace WELVAVEX.ControlBusiness
                             _Cargaaumentoexcel.Cols.Usuario_aplica = Usuario;
                             _Cargaaumentoexcel.Cols.Usuario_Modifica = Usuario;
                             _Cargaaumentoexcel.Cols.Fecha_Aplica = DateTime.Now;
-                            // State 2 marks the upload as applied. The result of this update is
-                            // not checked, so a failure here does not roll back the batch.
+                            // State 2 marks the upload as applied. A failure of this update
+                            // throws, so the whole batch is rolled back.
                             _Cargaaumentoexcel.Cols.Estado = 2;
-                            _Cargaaumentoexcel.ActualizarEstadoArchivo();
+                            if (!_Cargaaumentoexcel.ActualizarEstadoArchivo())
+                            {
+                                throw new Exception(_Cargaaumentoexcel.MsgError);
+                            }
 
                             // The commit happens only after every row and the header have been
                             // written, so the raises, actions and employee updates become visible
@@ -763,13 +766,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Cese.Guardar())
                     {
                         _Transaccion.RollBack();
-                        _Return = _Cese.MsgError;
+                        return _Return = _Cese.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    _Return = "Conexión inválida";
+                    return _Return = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
@@ -915,13 +918,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Cese.Eliminar())
                     {
                         _Transaccion.RollBack();
-                        _Return = _Cese.MsgError;
+                        return _Return = _Cese.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    _Return = "Conexión inválida";
+                    return _Return = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
