@@ -458,7 +458,7 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     this._Transaccion.RollBack();
-                    _Result = "Conexión inválida";
+                    return _Result = "Conexión inválida";
                 }
                 this._Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -491,13 +491,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_HorasNoLaboradas.Eliminar())
                     {
                         this._Transaccion.RollBack();
-                        _Result = _HorasNoLaboradas.MsgError;
+                        return _Result = _HorasNoLaboradas.MsgError;
                     }
                 }
                 else
                 {
                     this._Transaccion.RollBack();
-                    _Result = "Conexión inválida";
+                    return _Result = "Conexión inválida";
                 }
                 this._Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -797,13 +797,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Incapacidad.Guardar())
                     {
                         this._Transaccion.RollBack();
-                        _Result = _Incapacidad.MsgError;
+                        return _Result = _Incapacidad.MsgError;
                     }
                 }
                 else
                 {
                     this._Transaccion.RollBack();
-                    _Result = "Conexión inválida";
+                    return _Result = "Conexión inválida";
                 }
                 this._Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -835,13 +835,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Incapacidad.Eliminar())
                     {
                         this._Transaccion.RollBack();
-                        _Result = _Incapacidad.MsgError;
+                        return _Result = _Incapacidad.MsgError;
                     }
                 }
                 else
                 {
                     this._Transaccion.RollBack();
-                    _Result = "Conexión inválida";
+                    return _Result = "Conexión inválida";
                 }
                 this._Transaccion.Commit();
                 _Transaccion.Conexion.Close();
