@@ -168,13 +168,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_PreLiquidacionSalDevengados.Guardar())
                     {
                         _Transaccion.RollBack();
-                        pMsg = _PreLiquidacionSalDevengados.MsgError;
+                        return pMsg = _PreLiquidacionSalDevengados.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    pMsg = "Conexión inválida";
+                    return pMsg = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
@@ -210,13 +210,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_PreLiquidacionSalDevengados.Eliminar())
                     {
                         _Transaccion.RollBack();
-                        pMsg = _PreLiquidacionSalDevengados.MsgError;
+                        return pMsg = _PreLiquidacionSalDevengados.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    pMsg = "Conexión inválida";
+                    return pMsg = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
@@ -681,13 +681,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Recargos.Guardar())
                     {
                         _Transaccion.RollBack();
-                        pMsg = _Recargos.MsgError;
+                        return pMsg = _Recargos.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    pMsg = "Conexión inválida";
+                    return pMsg = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
@@ -723,13 +723,13 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Recargos.Eliminar())
                     {
                         _Transaccion.RollBack();
-                        pMsg = _Recargos.MsgError;
+                        return pMsg = _Recargos.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    pMsg = "Conexión inválida";
+                    return pMsg = "Conexión inválida";
                 }
 
                 _Transaccion.Commit();
