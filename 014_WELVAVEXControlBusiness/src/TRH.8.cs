@@ -73,13 +73,13 @@ namespace WELVAVEX.ControlBusiness
                             if (!_Suspension.Guardar())
                             {
                                 _Transaccion.RollBack();
-                                vMsgError = _Suspension.MsgError;
+                                return vMsgError = _Suspension.MsgError;
                             }
                         }
                         else
                         {
                             _Transaccion.RollBack();
-                            vMsgError = "Conexión inválida";
+                            return vMsgError = "Conexión inválida";
                         }
                         _Transaccion.Commit();
                         _Transaccion.Conexion.Close();
@@ -112,13 +112,13 @@ namespace WELVAVEX.ControlBusiness
                             if (!_Suspension.Eliminar())
                             {
                                 _Transaccion.RollBack();
-                                vMsgError = _Suspension.MsgError;
+                                return vMsgError = _Suspension.MsgError;
                             }
                         }
                         else
                         {
                             _Transaccion.RollBack();
-                            vMsgError = "Conexión inválida";
+                            return vMsgError = "Conexión inválida";
                         }
                         _Transaccion.Commit();
                         _Transaccion.Conexion.Close();
