@@ -368,15 +368,14 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Traslado.Guardar())
                     {
                         _Transaccion.RollBack();
-                        // The message is kept and execution continues to the end of the method,
-                        // instead of returning here.
-                        MsgError = _Traslado.MsgError;
+                        // The message is returned here, right after the rollback.
+                        return MsgError = _Traslado.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    MsgError = "Conexión inválida";
+                    return MsgError = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -415,15 +414,14 @@ namespace WELVAVEX.ControlBusiness
                     if (!_Traslado.Eliminar())
                     {
                         _Transaccion.RollBack();
-                        // The message is kept and execution continues to the end of the method,
-                        // instead of returning here.
-                        MsgError = _Traslado.MsgError;
+                        // The message is returned here, right after the rollback.
+                        return MsgError = _Traslado.MsgError;
                     }
                 }
                 else
                 {
                     _Transaccion.RollBack();
-                    MsgError = "Conexión inválida";
+                    return MsgError = "Conexión inválida";
                 }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
@@ -672,10 +670,9 @@ namespace WELVAVEX.ControlBusiness
                 else
                 {
                     _Transaccion.RollBack();
-                    MsgError = "Conexión inválida";
+                    return MsgError = "Conexión inválida";
                 }
-                // This line is reached after all steps succeed, and also after the
-                // invalid-connection branch.
+                // This line is reached only after all steps succeed.
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
                 return MsgError;
