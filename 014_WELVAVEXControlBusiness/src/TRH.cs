@@ -636,9 +636,8 @@ namespace WELVAVEX.ControlBusiness
                             break;
                     }
                     // Only employees returned by ListarValidaCese are processed; if none match,
-                    // the loop does nothing and the empty transaction is still committed with an
-                    // empty result.
-                    empleado.ListarValidaCese(filtro);
+                    // or the listing fails, its message is returned and nothing is committed.
+                    if (!empleado.ListarValidaCese(filtro)) { throw new Exception(empleado.MsgError); }
 
                     //aplicar cambios en aperiodico encabezado y detalle
                     foreach (var itemEmple in empleado.ColsList.OrderBy(x => x.Empleado))
