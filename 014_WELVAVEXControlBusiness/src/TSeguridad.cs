@@ -1283,7 +1283,7 @@ namespace WELVAVEX.ControlBusiness
             TSegUsuario _Obj = new TSegUsuario(_TransaccionSEG.Conexion);
             _Obj.Cols.Login = pLogin;
             _Obj.Cols.Password = pPassword;
-            _Obj.Cols.TipoValidacion = 0;
+            _Obj.Cols.TipoValidacion = (int)pTipoValidacion;
 
             if (_Obj.Login(pModulo_Id))
             {
@@ -2479,8 +2479,8 @@ namespace WELVAVEX.ControlBusiness
         public bool deleteUsuario(int pId, int pUsuario_Modifica)
         {
             _Usuario = new TSegUsuario(_TransaccionSEG.Conexion);
-            bool result = true;
-            if (_Usuario.deleteValidar(pId))
+            bool result = _Usuario.deleteValidar(pId);
+            if (result)
             {
                 _TransaccionSEG.BeginTransaction();
                 try
