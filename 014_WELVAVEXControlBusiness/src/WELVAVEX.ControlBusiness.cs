@@ -1033,6 +1033,12 @@ namespace WELVAVEX.ControlBusiness
                     // Callers parsing the result must allow for that.
                     msg = string.Format("ID:{0}", _CBDeposito.Cols.ID);
                 }
+                else
+                {
+                    _Transaccion.RollBack();
+                    return msg = "Conexión inválida";
+
+                }
                 _Transaccion.Commit();
                 _Transaccion.Conexion.Close();
                 return msg;
