@@ -161,8 +161,13 @@ namespace WELVAVEX.Planillas
 				var q = new TInsert(_Transaccion.Conexion);
 				// Guardar requests the office number from the sequence before building the insert,
 				// so Cols.Empresa must already be set. Next_Identity returns -1 on failure, and
-				// that -1 is still written as the id.
+				// the save then stops without inserting.
 				Cols.id = Next_Identity();
+				if (Cols.id == -1)
+				{
+					WELVAVEX.Mensajes.Metodos.Save_Msg(this, MsgError, "Guardar");
+					return false;
+				}
 				q.Table = "PL_Oficinas";
 				q.Into("Empresa", new TValue(Cols.Empresa));
 				q.Into("Area", new TValue(Cols.Area));
