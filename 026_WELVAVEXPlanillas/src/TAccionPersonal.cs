@@ -1055,9 +1055,13 @@ namespace WELVAVEX.Planillas
             {
                 Boolean resultado = true;
                 TInsert Insert = new TInsert(_Transaccion.Conexion);
-                // Next_Identity returns -1 when it fails, and that value goes into the insert as
-                // it is.
+                // Next_Identity returns -1 when it fails; the save stops there with MsgError set.
                 cols.Numero = Next_Identity();
+                if (cols.Numero == -1)
+                {
+                    Metodos.Save_Msg(this, MsgError, "Guardar");
+                    return false;
+                }
 
                 Insert.Table = "RH_AccionPersonal";
                 Insert.Into("Empresa", new TValue(cols.Empresa));
