@@ -203,12 +203,12 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(tqResultado.Data);
-                        // Field<decimal> throws on a null sum, which the catch below turns into a
-                        // false result with the exception text.
+                        // A null sum is read as zero, so an employee with no matching headers gets
+                        // zero totals.
                         cols = new TRegDetalleAdelantoCesantia
                         {
-                            Dias_Cesantia = (decimal)_Data.Tables[0].Rows[0].Field<decimal>("Dias_Cesantia"),
-                            Total_Cesantia = (decimal)_Data.Tables[0].Rows[0].Field<decimal>("Total_Cesantia")
+                            Dias_Cesantia = (decimal)(_Data.Tables[0].Rows[0].Field<decimal?>("Dias_Cesantia") ?? 0m),
+                            Total_Cesantia = (decimal)(_Data.Tables[0].Rows[0].Field<decimal?>("Total_Cesantia") ?? 0m)
                         };
 
                         return true;
