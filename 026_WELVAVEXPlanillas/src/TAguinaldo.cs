@@ -187,8 +187,8 @@ namespace WELVAVEX.Planillas
                     // data.
                     if (wProcedimiento.RowAfected > 0)
                     {
-                        // _Data is not cleared first, so after an earlier load Tables[0] is an
-                        // older table and the reads below use that instead.
+                        // _Data is cleared first so that Tables[0] is the table just returned.
+                        Clear();
                         _Data.Tables.Add(wProcedimiento.Data);
                         Cols = new TRegAguinaldo();
                         Cols.Empresa = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("Empresa"));
@@ -313,8 +313,7 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(wQuery.Data);
-                        // Appends to ColsList without clearing it, so repeated calls accumulate
-                        // rows.
+                        // Replaces the contents of ColsList with the rows of this query.
                         Record_Load_List();
                         return true;
                     }
@@ -344,6 +343,7 @@ namespace WELVAVEX.Planillas
         #region     "Metodos Privados"
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach(DataRow _item in _Data.Tables[0].Rows)
             {
                 TRegAguinaldo _ItemRow = new TRegAguinaldo();
@@ -394,6 +394,8 @@ namespace WELVAVEX.Planillas
                 if (storeProcedureTrans.Execute())
                 {
                     storeProcedureTrans.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(storeProcedureTrans.Data);
                     // Throws when the procedure returns no rows; the catch turns that into -1.
                     Siguiente = (int)storeProcedureTrans.Data.Rows[0].Field<int>(0);
