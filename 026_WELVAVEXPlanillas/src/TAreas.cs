@@ -150,9 +150,13 @@ namespace WELVAVEX.Planillas
                 bool resultado = true;
                 TInsert consulta = new TInsert(_Transaccion.Conexion);
 
-                // Next_Identity returns -1 when it fails. Nothing here checks for that, so the
-                // insert is then attempted with Id -1.
+                // Next_Identity returns -1 when it fails, and the insert is then not attempted;
+                // MsgError already holds the reason.
                 Cols.Id = Next_Identity();
+                if (Cols.Id == -1)
+                {
+                    return false;
+                }
 
                 consulta.Table = "PL_Areas";
                 consulta.Into("Id", new TValue(Cols.Id));
@@ -358,6 +362,10 @@ namespace WELVAVEX.Planillas
                 if (Qry.Execute())
                 {
                     Qry.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
 
                     _Data.Tables.Add(Qry.Data);
                     iResul = Qry.Data.Rows[0].Field<int>(0);
