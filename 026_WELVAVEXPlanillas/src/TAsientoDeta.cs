@@ -665,6 +665,7 @@ namespace WELVAVEX.Planillas
                 if (SP.Execute())
                 {
                     SP.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo")) _Data.Tables.Remove("Consecutivo");
                     // The result table is added to _Data without Clear, so it sits after any table
                     // already loaded.
                     _Data.Tables.Add(SP.Data);
