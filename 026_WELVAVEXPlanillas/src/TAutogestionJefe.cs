@@ -844,8 +844,8 @@ namespace WELVAVEX.Planillas
                 Consulta.Param(new TValue(string.Format("{0:yyyyMMdd}", pFechaDesde)));
                 Consulta.Param(new TValue(string.Format("{0:yyyyMMdd}", pFechaHasta)));
 
-                // If Execute fails without throwing, the fresh record comes back with no MsgError
-                // and DiasSolicitados left at its default.
+                // If Execute fails without throwing, the record comes back carrying the
+                // procedure's error in MsgError.
                 if (Consulta.Execute())
                 {
                     if (Consulta.RowAfected > 0)
@@ -866,6 +866,10 @@ namespace WELVAVEX.Planillas
                         _registro.DiasSolicitados = 0;
                         return _registro;
                     }
+                }
+                else
+                {
+                    _registro.MsgError = Consulta.MSG_Error;
                 }
             }
             catch (Exception e)
