@@ -297,8 +297,8 @@ namespace WELVAVEX.Planillas
 
                         this.Clear();
                         base._Data.Tables.Add(SqlQry.Data);
-                        // ColsList is not cleared first, so rows from an earlier Listar call on
-                        // the same instance stay in it.
+                        // ColsList is cleared first, so it only holds the rows of this call.
+                        this.ColsList.Clear();
                         this.Record_Load_List();
 
                         return true;
