@@ -598,6 +598,11 @@ namespace WELVAVEX.Planillas
                 // back into Cols for the detail insert.
                 Cols.ID = Next_Identity();
 
+                if (Cols.ID == -1)
+                {
+                    return false;
+                }
+
                 _Insert.Table = "PL_CargaIngDed_Excel";
 
                 _Insert.Into("Empresa", new TValue(Cols.Empresa));
@@ -910,6 +915,11 @@ namespace WELVAVEX.Planillas
                     // The result is added to _Data as the "Consecutivo" table. The value is read
                     // from the first column of the first row.
                     _Store.Data.TableName = "Consecutivo";
+
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
 
                     _Data.Tables.Add(_Store.Data);
 
