@@ -174,9 +174,13 @@ namespace WELVAVEX.Planillas
             {
                 bool resultado = true;
                 TInsert _query = new TInsert(this._Transaccion.Conexion);
-                // Next_Identity returns -1 on failure, and the insert still runs with id -1. The
+                // Next_Identity returns -1 on failure, and then the insert is not attempted. The
                 // counter is drawn before the insert, so a failed insert still uses up a number.
                 Cols.id = this.Next_Identity();
+                if (Cols.id == -1)
+                {
+                    return false;
+                }
 //************************************
                 _query.Table = "PL_Categoria";
                 _query.Into("id", new TValue(this.Cols.id));
@@ -319,6 +323,10 @@ namespace WELVAVEX.Planillas
                     _query.Data.TableName = "Consecutivo";
                     // The result is kept in _Data under the name "Consecutivo". A later Clear from
                     // ListKey or Listar discards it.
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                    {
+                        this._Data.Tables.Remove("Consecutivo");
+                    }
                     this._Data.Tables.Add(_query.Data);
                     resultado = _query.Data.Rows[0].Field<int>(0);
                 }
