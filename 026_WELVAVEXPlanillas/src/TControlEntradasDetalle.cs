@@ -314,8 +314,9 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
-            // Rows are appended to ColsList, which is never cleared here. A second Listar on the
-            // same instance keeps the entries from the first call ahead of the new ones.
+            // ColsList is cleared before the rows are appended, so a second Listar on the same
+            // instance returns only the entries from its own call.
+            ColsList.Clear();
             foreach (System.Data.DataRow Item in _Data.Tables[0].Rows)
             {
                 AccesoTablas.TRegControlEntradasDetalle Colum = new AccesoTablas.TRegControlEntradasDetalle();
@@ -387,10 +388,11 @@ namespace WELVAVEX.Planillas
 
                 if (Consulta.Execute())
                 {
-                    // The result is named "Consecutivo" and kept in _Data. If a table with that
-                    // name is already there because Clear() has not run since an earlier call,
-                    // DataSet raises a duplicate-name exception, and the catch returns -1.
+                    // The result is named "Consecutivo" and kept in _Data. A table with that
+                    // name left from an earlier call is removed first, so the add does not raise
+                    // a duplicate-name exception.
                     Consulta.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo")) _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(Consulta.Data);
                     // The number is taken from the first column of the first row as an int. An
                     // empty result throws here and the catch returns -1. A value of another type
