@@ -513,8 +513,8 @@ namespace WELVAVEX.Planillas
             Cols = new TRegControlEntradasEncabezado();
 
             // Field<T> requires exact column types and throws on DBNull for value types, so a null
-            // date, payroll number or hourly pay in any row makes the whole read fail into the
-            // catch.
+            // date in any row makes the whole read fail into the catch. The applied payroll
+            // number, payroll type and hourly pay are read as nullable and default to zero.
             Cols.ID = pItem.Field<long>("ID");
             Cols.Empresa = pItem.Field<int>("Empresa");
             Cols.Sucursal = pItem.Field<int>("Sucursal");
@@ -531,14 +531,14 @@ namespace WELVAVEX.Planillas
             Cols.NominaAplicaRM = pItem.Field<int>("NominaAplicaRM");
             Cols.Usuario_AplicaRM = pItem.Field<string>("Usuario_AplicaRM");
             Cols.Fecha_AplicaPL = pItem.Field<DateTime>("Fecha_AplicaPL");
-            Cols.NominaAplicaPL = pItem.Field<int>("NominaAplicaPL");
+            Cols.NominaAplicaPL = pItem.Field<int?>("NominaAplicaPL") ?? 0;
             Cols.Usuario_AplicaPL = pItem.Field<string>("Usuario_AplicaPL");
             Cols.NomCompleto = pItem.Field<string>("NomCompleto");
-            Cols.TipoPlanilla = pItem.Field<int>("TipoPlanilla");
+            Cols.TipoPlanilla = pItem.Field<int?>("TipoPlanilla") ?? 0;
             // SucNombre is never read from the row; it is looked up in ListaSuc, so the caller
             // must fill ListaSuc before listing or every branch name comes back "Indefinido".
             Cols.SucNombre = NombreSucursal(Cols.Sucursal);
-            Cols.SalHora = pItem.Field<decimal>("SalHora");
+            Cols.SalHora = pItem.Field<decimal?>("SalHora") ?? 0;
 
             return Cols;
         }
@@ -576,6 +576,10 @@ namespace WELVAVEX.Planillas
                 if (query.Execute())
                 {
                     query.Data.TableName = "Consecutivo"; 
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                    {
+                        this._Data.Tables.Remove("Consecutivo");
+                    }
                     this._Data.Tables.Add(query.Data);
                     // Throws if the procedure returns no rows or a non-int first column; the catch
                     // then returns -1.
