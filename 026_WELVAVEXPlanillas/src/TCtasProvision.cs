@@ -380,7 +380,7 @@ namespace WELVAVEX.Planillas
 
                 // Saved entries are matched on the full key: company, area, department, section,
                 // the office Id and the provision Id.
-                TJoin JCtasProvision = new TJoin(TTipoJoin.tlInnerJoin, "Pl_CtasProvision", "B");
+                TJoin JCtasProvision = new TJoin(TTipoJoin.LeftJoin, "Pl_CtasProvision", "B");
                 JCtasProvision.Where(new TField("B", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
                 JCtasProvision.Where(new TField("B", "Area"), OperadoresFiltros.opIgual, new TField("C", "Area"));
                 JCtasProvision.Where(new TField("B", "Depto"), OperadoresFiltros.opIgual, new TField("C", "Depto"));
@@ -388,11 +388,11 @@ namespace WELVAVEX.Planillas
                 JCtasProvision.Where(new TField("B", "Oficina"), OperadoresFiltros.opIgual, new TField("C", "Id"));
                 JCtasProvision.Where(new TField("B", "Provision"), OperadoresFiltros.opIgual, new TField("P", "Id"));
 
-                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "D");
+                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "D");
                 JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
                 JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo"));
 
-                TJoin JCatalogo1 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo", "E");
+                TJoin JCatalogo1 = new TJoin(TTipoJoin.LeftJoin, "Catalogo", "E");
                 JCatalogo1.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
                 JCatalogo1.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("B", "CtaContable"));
 
@@ -403,19 +403,19 @@ namespace WELVAVEX.Planillas
                 JCatalogo2.Where(new TField("F", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
                 JCatalogo2.Where(new TField("F", "ID"), OperadoresFiltros.opIgual, new TField("P", "Cuenta_Gasto"));
 
-                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "G");
+                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "G");
                 JCatalogo_Centro_Costo2.Where(new TField("G", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
                 JCatalogo_Centro_Costo2.Where(new TField("G", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo2"));
 
-                TJoin JCatalogo_Centro_Costo3 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "H");
+                TJoin JCatalogo_Centro_Costo3 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "H");
                 JCatalogo_Centro_Costo3.Where(new TField("H", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
                 JCatalogo_Centro_Costo3.Where(new TField("H", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo3"));
 
-                TJoin JCatalogo_Centro_Costo4 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "J");
+                TJoin JCatalogo_Centro_Costo4 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "J");
                 JCatalogo_Centro_Costo4.Where(new TField("J", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
                 JCatalogo_Centro_Costo4.Where(new TField("J", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo4"));
 
-                TJoin JCatalogo_Centro_Costo5 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "K");
+                TJoin JCatalogo_Centro_Costo5 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "K");
                 JCatalogo_Centro_Costo5.Where(new TField("K", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
                 JCatalogo_Centro_Costo5.Where(new TField("K", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo5"));
 
@@ -585,12 +585,12 @@ namespace WELVAVEX.Planillas
                 JCtasProvision2.Where(new TField("B", "Provision"), OperadoresFiltros.opIgual, new TField("P", "Id"));
 
                 TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "D");
-                JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("C", "Centro_Costo"));
+                JCatalogo_Centro_Costo2.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
+                JCatalogo_Centro_Costo2.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("C", "Centro_Costo"));
 
                 TJoin JCatalogo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo", "E");
-                JCatalogo.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
-                JCatalogo.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("P", "CtaContable"));
+                JCatalogo2.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
+                JCatalogo2.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("P", "CtaContable"));
 
                 Query2.Selected(new TValue(1, "Ordene"));
                 Query2.Selected(new TField("C", "Empresa"));
@@ -605,18 +605,18 @@ namespace WELVAVEX.Planillas
                 Query2.Selected(new TGetDate("Usuario_Fecha_Actualiza"));
                 Query2.Selected(new TField("P", "Descripcion"));
 
-                Query.Selected(new TField("D", "Centro_Costo", "Centro_CostoStr"));
-                Query.Selected(new TField("D", "Nombre", "Centro_CostoNom"));
-                Query.Selected(new TField("E", "Cuenta", "CtaContableStr"));
-                Query.Selected(new TField("E", "Nombre", "CtaContableNom"));
+                Query2.Selected(new TField("D", "Centro_Costo", "Centro_CostoStr"));
+                Query2.Selected(new TField("D", "Nombre", "Centro_CostoNom"));
+                Query2.Selected(new TField("E", "Cuenta", "CtaContableStr"));
+                Query2.Selected(new TField("E", "Nombre", "CtaContableNom"));
 
                 Query2.From(new TFrom("Pl_Provisiones", "P", true));
                 Query2.From(JPlOficinas);
                 Query2.From(JCtasProvision2);
-                Query.From(JCatalogo_Centro_Costo2);
-                Query.From(JCatalogo2);
+                Query2.From(JCatalogo_Centro_Costo2);
+                Query2.From(JCatalogo2);
 
-                Query2.Where(new TField("I", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
+                Query2.Where(new TField("P", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
                 Query2.Where(new TField("C", "Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
                 Query2.Where(new TField("C", "Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
                 Query2.Where(new TField("C", "Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
@@ -634,7 +634,7 @@ namespace WELVAVEX.Planillas
                     {
                         base._Eof = false;
                         Clear();
-                        base._Data.Tables.Add(Query.Data);
+                        base._Data.Tables.Add(Union.Data);
 
                         Record_Load_List();
 
@@ -771,6 +771,9 @@ namespace WELVAVEX.Planillas
                     // The procedure result is kept in _Data under its own table name alongside
                     // whatever tables are already there.
                     SP.Data.TableName = "Consecutivo";
+
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
 
                     _Data.Tables.Add(SP.Data);
 
