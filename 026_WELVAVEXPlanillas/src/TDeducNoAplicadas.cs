@@ -467,6 +467,8 @@ namespace WELVAVEX.Planillas
                 if (procedure.Execute())
                 {
                     procedure.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(procedure.Data);
                     // Throws if the procedure returns no rows. The catch turns that into -1.
                     Result = DataRowExtensions.Field<int>(procedure.Data.Rows[0],0);
