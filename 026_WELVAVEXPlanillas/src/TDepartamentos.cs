@@ -165,6 +165,11 @@ namespace WELVAVEX.Planillas
                 // The Id comes from the stored counter before the insert is built, so Cols.Id
                 // holds the new number even if the insert then fails.
                 Cols.Id = Next_Identity();
+                if (Cols.Id == -1)
+                {
+                    Metodos.Save_Msg(this, this.MsgError, "Guardar");
+                    return false;
+                }
                 smt.Table = "PL_Departamentos";
 
                 smt.Into("Empresa", new TValue(this.Cols.Empresa));
@@ -232,11 +237,11 @@ namespace WELVAVEX.Planillas
                 {
                     if (smt.RowCount > 0)
                     {
-                        // ColsList is not reset here, so rows from an earlier Listar call stay and
-                        // the new rows are appended after them.
+                        // ColsList is reset here, so it holds only the rows from this call.
                         this._Eof = false;
                         this.Clear();
                         this._Data.Tables.Add(smt.Data);
+                        this.ColsList.Clear();
                         this.Record_Load_List();
 
                         return true;
@@ -340,6 +345,8 @@ namespace WELVAVEX.Planillas
                     // ListKey call Clear before adding their own table, so their reads from
                     // Tables[0] do not see this one.
                     smt.Data.TableName = "Consecutivo";
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                        this._Data.Tables.Remove("Consecutivo");
                     this._Data.Tables.Add(smt.Data);
                     // The new number is read from the first column of the first row the procedure
                     // returns.
