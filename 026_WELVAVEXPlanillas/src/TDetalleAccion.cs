@@ -148,8 +148,8 @@ namespace WELVAVEX.Planillas
                 TQuery q = new TQuery(_Transaccion.Conexion);
                 q.Selected(new TField("CP", "Empleado"));
                 q.Selected(new TField("CP", "Numero"));
-                q.Selected(new TField("PA", "Descripcion","PuestoNuevo"));
-                q.Selected(new TField("PN", "Descripcion","PuestoAnterior"));
+                q.Selected(new TField("PA", "Descripcion","PuestoAnterior"));
+                q.Selected(new TField("PN", "Descripcion","PuestoNuevo"));
                 q.Selected(new TField("AC", "Tipo"));
                 q.Selected(new TField("AC", "Comentario"));
                 q.Selected(new TField("AC", "Estado"));
@@ -682,13 +682,22 @@ namespace WELVAVEX.Planillas
         /// </summary>
         public bool getDetallePermisoPorAnioyMes(int empresa_id, char Estado, string Tipo, int Mes, int Anio)
         {            
+            TJoin jAP = new TJoin(TTipoJoin.Left_Join, "RH_AccionPersonal", "AC");
+            jAP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("P", "empresa"));
+            jAP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("P", "empleado"));
+            jAP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("P", "Numero"));
+
             TQuery q = new TQuery(_Transaccion.Conexion);
+            q.Selected(new TField("P", "Empleado"));
+            q.Selected(new TField("P", "Numero"));
             q.Selected(new TField("P", "DiasAAplicar"));
             q.Selected(new TField("P", "Desde"));
             q.Selected(new TField("P", "Hasta"));
             q.Selected(new TField("P","Tipo","Tipo"));
+            q.Selected(new TField("AC", "Comentario"));
 
             q.From(new TFrom("RH_Permisos", "P", true));
+            q.From(jAP);
             q.Where(new TField("P", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
             // Estado is sent as a one-character string to match a text column.
             q.Where(new TField("P", "Estado"), OperadoresFiltros.Igual, new TValue(Estado.ToString()));
@@ -696,12 +705,12 @@ namespace WELVAVEX.Planillas
             // Mes must be at least the start month and at most the end month. For example, Desde
             // 15/03 and Hasta 10/05 match Mes 4. The month and year tests are independent, so a
             // range from 01/12 to 15/01 matches no month.
-            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("","datepart(month,Desde)"));
-            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("","datepart(month,Hasta)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("","datepart(month,P.Desde)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("","datepart(month,P.Hasta)"));
             // The year test works the same way. A leave with both dates in 2024 matches only Anio
             // 2024.
-            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("","datepart(year,Desde)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("","datepart(year,Hasta)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("","datepart(year,P.Desde)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("","datepart(year,P.Hasta)"));
 
             if (q.Open())
             {
@@ -713,7 +722,7 @@ namespace WELVAVEX.Planillas
                     {
                         colsDetalle = new TRegDetalleAccion();
                         colsDetalle.Empleado = Convert.ToInt32(row["Empleado"]);
-                        colsDetalle.DiasAplicar = Convert.ToDecimal(row["DiasAplicar"]);
+                        colsDetalle.DiasAplicar = Convert.ToDecimal(row["DiasAAplicar"]);
                         colsDetalle.Numero = Convert.ToInt32(row["Numero"]);
                         colsDetalle.Desde = Convert.ToDateTime(row["Desde"]).ToString("dd/MM/yyyy");
                         colsDetalle.Hasta = Convert.ToDateTime(row["Hasta"]).ToString("dd/MM/yyyy");
@@ -902,10 +911,10 @@ namespace WELVAVEX.Planillas
             q.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));            
             // The dates tested are the detail's (A), not the sick leave's. When no detail matched,
             // A's dates are NULL, the comparisons are not true, and the row is excluded.
-            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("", "datepart(month,A.Desde)"));
-            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("", "datepart(month,A.Hasta)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("", "datepart(year,A.Desde)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("", "datepart(year,A.Hasta)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("", "datepart(month,A.Desde)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("", "datepart(month,A.Hasta)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("", "datepart(year,A.Desde)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("", "datepart(year,A.Hasta)"));
 
             if (q.Open())
             {
@@ -1238,6 +1247,11 @@ namespace WELVAVEX.Planillas
             {
                 if (Version == "V")
                 {
+                    TJoin jSU = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    jSU.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("S", "empresa"));
+                    jSU.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("S", "empleado"));
+                    jSU.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("S", "Numero"));
+
                     TQuery q = new TQuery(_Transaccion.Conexion);
                     q.Selected(new TField("S", "Empleado"));
                     q.Selected(new TField("S", "Numero"));
@@ -1250,8 +1264,11 @@ namespace WELVAVEX.Planillas
                     q.Selected(new TField("S", "Hasta"));
                     q.Selected(new TField("S", "DiasAAplicar"));
                     q.Selected(new TField("S", "DiasSaldo"));
+                    q.Selected(new TField("AC", "Fecha"));
+                    q.Selected(new TField("AC", "Comentario"));
 
                     q.From(new TFrom("RH_Suspencion", "S", true));
+                    q.From(jSU);
 
                     q.Where(new TField("S", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
                     q.Where(new TField("S", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
