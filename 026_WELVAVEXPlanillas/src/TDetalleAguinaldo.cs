@@ -168,8 +168,8 @@ namespace WELVAVEX.Planillas
                             cols.Mes = qConsulta.Data.Rows[i].Field<int>("mes");
                             cols.Ano = qConsulta.Data.Rows[i].Field<int>("Ano");
                             cols.Monto = qConsulta.Data.Rows[i].Field<decimal>("Ingresos");
-                            cols.Aguinaldo = qConsulta.Data.Rows[i].Field<decimal>("Aguinaldo");
-                            cols.Acumulado = qConsulta.Data.Rows[i].Field<decimal>("acumulado");
+                            cols.Aguinaldo = Convert.ToDecimal(qConsulta.Data.Rows[i]["Aguinaldo"]);
+                            cols.Acumulado = Convert.ToDecimal(qConsulta.Data.Rows[i]["acumulado"]);
                             cols.Periodo = qConsulta.Data.Rows[i].Field<string>("Periodo");
                             Lista.Add(cols);
                         }
