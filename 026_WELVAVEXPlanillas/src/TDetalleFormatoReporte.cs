@@ -226,8 +226,8 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(qConsulta.Data);
-                        // ColsList is never cleared, so repeated calls add to what earlier calls
-                        // loaded.
+                        // ColsList is emptied first, so it holds only this call's rows.
+                        ColsList.Clear();
                         Record_Load_List();
                         return true;
                     }
@@ -306,6 +306,7 @@ namespace WELVAVEX.Planillas
                 if (qConsulta.Execute())
                 {
                     qConsulta.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo")) { _Data.Tables.Remove("Consecutivo"); }
                     // The result table is added to _Data without clearing, so a later Clear is
                     // expected before Tables[0] is read again.
                     _Data.Tables.Add(qConsulta.Data);
