@@ -192,9 +192,13 @@ namespace WELVAVEX.Planillas
                 bool vR = true;
                 TInsert Inst = new TInsert(_Transaccion.Conexion);
                 // The key is drawn before the insert is built, so a counter value is consumed even
-                // when the insert later fails. If the counter call fails, Embargo is -1 and that
-                // value is what gets inserted.
+                // when the insert later fails. If the counter call fails, Embargo is -1 and
+                // nothing is inserted.
                 Cols.Embargo = Next_Identity();
+                if (Cols.Embargo == -1)
+                {
+                    return false;
+                }
                 Inst.Table = "pl_EmbargosPensiones";
                 Inst.Into("Empresa", new TValue(Cols.Empresa));
                 Inst.Into("Empleado", new TValue(Cols.Empleado));
@@ -467,7 +471,7 @@ namespace WELVAVEX.Planillas
         /// Rebuilds and returns the shared Cols field itself rather than a fresh local, so after a
         /// list load Cols holds the last row read. Every nullable column read here through
         /// Field&lt;Int32&gt;, Field&lt;decimal&gt; or Field&lt;DateTime&gt; throws on a database
-        /// NULL, for example an unset FechaAnula.
+        /// NULL, except FechaAnula, which is left unset when NULL.
         /// </summary>
         private TRegEmbargosPensiones Record_Col(DataRow pItem)
         {
@@ -485,7 +489,10 @@ namespace WELVAVEX.Planillas
             Cols.Estado = pItem.Field<string>("Estado");
             Cols.ComentarioAnula = pItem.Field<string>("ComentarioAnula");
             Cols.UsuarioAnula = pItem.Field<string>("UsuarioAnula");
-            Cols.FechaAnula = pItem.Field<DateTime>("FechaAnula");
+            if (!pItem.IsNull("FechaAnula"))
+            {
+                Cols.FechaAnula = pItem.Field<DateTime>("FechaAnula");
+            }
             Cols.Monto_Aguinaldo = pItem.Field<decimal>("Monto_Aguinaldo");
             Cols.SalarioEscolar = pItem.Field<decimal>("SalarioEscolar");
             Cols.Usuario_Modifica = pItem.Field<string>("Usuario_Modifica");
@@ -516,6 +523,10 @@ namespace WELVAVEX.Planillas
                     // The result table is also added to _Data under the name "Consecutivo", so
                     // _Data carries it alongside any table loaded earlier.
                     SP.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(SP.Data);
                     // Only the first column of the first row is read; an empty result set throws
                     // here and is turned into -1 by the catch.
