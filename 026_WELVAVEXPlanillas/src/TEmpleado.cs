@@ -2106,8 +2106,8 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.TipoColilla == "SHI")
                 {
-                    query.Selected(new TField("", "cast(abs(ceiling(-(datediff(month,A.fecha_antiguedad, C.Hasta)))) as int)", "Antiguedad_Empresa"));
-                    query.Selected(new TField("", "cast(abs(ceiling(-(datediff(month,A.fecha_antiguedad, C.Hasta) + A.Antiguedad_Reconocida * 12.0))) as int)", "Antiguedad_Acumula"));
+                    query.Selected(new TField("", "cast(abs(ceiling(-(datediff(month,A.fecha_antiguedad, C.Hasta))/12.0)) as int)", "Antiguedad_Empresa"));
+                    query.Selected(new TField("", "cast(abs(ceiling(-(datediff(month,A.fecha_antiguedad, C.Hasta) + A.Antiguedad_Reconocida * 12.0)/12.0)) as int)", "Antiguedad_Acumula"));
                 }
 
                 if (pParam.TipoColilla == "SAD")
