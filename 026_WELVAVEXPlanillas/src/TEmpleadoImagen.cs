@@ -163,10 +163,10 @@ namespace WELVAVEX.Planillas
                 if (Q.Execute() == true)
                 {
                     TQuery R2 = new TQuery(_Transaccion.Conexion);
-                    // Reads the last identity value of PL_Empleado_Imagen and uses it as the new
-                    // record's Consecutivo. If this query fails, Consecutivo keeps its previous
-                    // value.
-                    R2.Selected(new TField("IDENT_CURRENT('PL_Empleado_Imagen')"));
+                    // Reads the last identity value generated on this connection's session and uses
+                    // it as the new record's Consecutivo. If this query fails, Consecutivo keeps its
+                    // previous value.
+                    R2.Selected(new TField("@@IDENTITY"));
 
                     if (R2.Open() == true)
                     {
@@ -339,6 +339,10 @@ namespace WELVAVEX.Planillas
                 if (Q.Execute() == true)
                 {
                     Q.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     // The result table is also added to _Data under the name "Consecutivo".
                     _Data.Tables.Add(Q.Data);
                     R = Q.Data.Rows[0].Field<int>(0);
