@@ -409,6 +409,10 @@ namespace WELVAVEX.Planillas
                     // The result table is named and kept in _Data, so it sits next to whatever
                     // table a previous listing left there.
                     sp.Data.TableName = "Consecutivo";
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                    {
+                        this._Data.Tables.Remove("Consecutivo");
+                    }
                     this._Data.Tables.Add(sp.Data);
                     // If the procedure returns no rows, Rows[0] throws and the catch block returns
                     // -1, the same value as an execution failure.
