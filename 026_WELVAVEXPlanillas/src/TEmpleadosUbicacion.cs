@@ -378,11 +378,11 @@ namespace WELVAVEX.Planillas
                 Oficina.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("F", "Seccion"));
 
 
-                // Although declared INNER, this join comes last after the LEFT joins and carries
+                // This LEFT join comes last after the other LEFT joins and carries
                 // the employee filter in its ON clause; the null handling in the CASE below and in
                 // the selected audit columns is what lets offices without a placement still
                 // appear.
-                TJoin Ubicacion = new TJoin(TTipoJoin.Inner, "PL_Empleados_Ubicacion", "A");
+                TJoin Ubicacion = new TJoin(TTipoJoin.Left, "PL_Empleados_Ubicacion", "A");
                 Ubicacion.Where(new TField("F", "Empresa"),OperadoresFiltros._igual_, new TField("A", "Empresa"));
                 Ubicacion.Where(new TField("F", "Area"),OperadoresFiltros._igual_, new TField("A", "Area"));
                 Ubicacion.Where(new TField("F", "Depto"),OperadoresFiltros._igual_, new TField("A", "Depto"));
@@ -543,6 +543,8 @@ namespace WELVAVEX.Planillas
                 if (sql.Execute())
                 {
                     sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     // The result table is renamed before it is added so it does not clash by name
                     // with tables already in _Data.
                     _Data.Tables.Add(sql.Data);

@@ -160,7 +160,10 @@ namespace WELVAVEX.ControlBusiness.Tests
 
             Assert.Equal("", new TPlanilla().EmpleadosUbicacion_GuardaElimina(_Llave, Empresa + 6, 1, "test", vUbicacion));
 
-            TRegEmpleadosUbicacion vOficina = Assert.Single(new TPlanilla().EmpleadosUbicacion_ListarAsociado(_Llave, new ParamFilter { Empresa = Empresa + 6, Empleado = 1 }));
+            // Every office of the company is listed; Disponible marks the ones the employee is placed in.
+            List<TRegEmpleadosUbicacion> vOficinas = new TPlanilla().EmpleadosUbicacion_ListarAsociado(_Llave, new ParamFilter { Empresa = Empresa + 6, Empleado = 1 });
+            Assert.Equal(new[] { 1, 2 }, vOficinas.Select(o => o.Oficina).OrderBy(o => o));
+            TRegEmpleadosUbicacion vOficina = Assert.Single(vOficinas.Where(o => o.Disponible));
             Assert.Equal("Turno B", vOficina.OficinaD);
             Assert.Equal("test", vOficina.Usuario_Modifica);
         }
