@@ -1054,8 +1054,9 @@ namespace WELVAVEX.Planillas
             {
                 if (Query.RowCount > 0)
                 {
-                    // The result table is attached to the shared `_Data` set, and the row is then
-                    // read from its first table.
+                    // The result table replaces any earlier one in the shared `_Data` set, and the
+                    // row is then read from its first table.
+                    _Data.Tables.Clear();
                     _Data.Tables.Add(Query.Data);
                     DataRow Row = _Data.Tables[0].Rows[0];
                     TRegEmpresas Registro = new TRegEmpresas();
@@ -1189,6 +1190,7 @@ namespace WELVAVEX.Planillas
                 {
                     // Same pattern as `ListKey`: the table goes into the shared `_Data` set before
                     // the first row is read.
+                    _Data.Tables.Clear();
                     _Data.Tables.Add(Query.Data);
                     DataRow Row = _Data.Tables[0].Rows[0];
                     TRegEmpresas Registro = new TRegEmpresas();
