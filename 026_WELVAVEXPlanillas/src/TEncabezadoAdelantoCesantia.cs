@@ -285,6 +285,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 List<TRegEncabezadoAdelantoCesantia> Lista = new List<TRegEncabezadoAdelantoCesantia>();
+                ColsList.Clear();
 
                 TQuery Sql = new TQuery(_Transaccion.Conexion);
                 Sql.Selected(new TField("A", "Id"));
@@ -333,8 +334,8 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(Sql.Data);
-                        // Rows are appended to ColsList without clearing it, so calling Listar
-                        // twice on one instance accumulates the results of both calls.
+                        // ColsList was emptied at the start of Listar, so it holds only this
+                        // call's results.
                         Record_Load_List();
                         return true;
                     }
@@ -413,6 +414,8 @@ namespace WELVAVEX.Planillas
                 if (sql.Execute())
                 {
                     sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     // The result table is added to _Data alongside any query table. A later Clear
                     // in ListKey or Listar is what keeps Tables[0] pointing at query data.
                     _Data.Tables.Add(sql.Data);
