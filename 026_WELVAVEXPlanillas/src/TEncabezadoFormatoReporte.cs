@@ -140,9 +140,13 @@ namespace WELVAVEX.Planillas
                 bool Fg_Ok = true;
                 TInsert Ist = new TInsert(_Transaccion.Conexion);
 
-                // If Next_Identity fails, Id becomes -1 and the insert is still attempted with
-                // that value.
+                // If Next_Identity fails, Id becomes -1 and the save stops without inserting.
                 Cols.Id = Next_Identity();
+                if (Cols.Id == -1)
+                {
+                    Metodos.Save_Msg(this, MsgError, "Guardar");
+                    return (false);
+                }
                 Ist.Table = "Pl_Encabezado_FormatoReporte";
                 Ist.Into("Empresa", new TValue(Cols.Empresa));
                 Ist.Into("Id", new TValue(Cols.Id));
@@ -175,6 +179,7 @@ namespace WELVAVEX.Planillas
             try
             {
                 List<TRegEncabezadoFormatoReporte> Lista = new List<TRegEncabezadoFormatoReporte>();
+                ColsList.Clear();
 
                 TQuery Sql = new TQuery(_Transaccion.Conexion);
                 Sql.Selected(new TField("A", "Empresa"));
@@ -201,8 +206,7 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(Sql.Data);
-                        // Appends to ColsList without clearing it first. Repeated calls on the
-                        // same instance add duplicate entries.
+                        // Appends to ColsList, which was cleared at the start of the call.
                         Record_Load_List();
                         return true;
                     }
@@ -274,6 +278,10 @@ namespace WELVAVEX.Planillas
                 if (sql.Execute())
                 {
                     sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(sql.Data);
                     Identity = sql.Data.Rows[0].Field<int>(0);
                 }
