@@ -196,8 +196,8 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(SQLdc.Data);
-                        // Rows are appended to ColsList without clearing it, so repeated calls
-                        // build up results.
+                        // ColsList is emptied first so it holds only the rows of this call.
+                        ColsList.Clear();
                         Record_Load_List();
                         return true;
                     }
@@ -270,8 +270,11 @@ namespace WELVAVEX.Planillas
                 if (Procedure.Execute())
                 {
                     Procedure.Data.TableName = "Consecutivo";
-                    // The table is added to _Data as Consecutivo. A second call made without Clear
-                    // in between throws on the duplicate name and returns -1.
+                    // The table is added to _Data as Consecutivo, replacing any earlier one.
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(Procedure.Data);
                     vNumReg = Procedure.Data.Rows[0].Field<int>(0);
                 }
