@@ -120,15 +120,19 @@ namespace WELVAVEX.Planillas
             {
                 TRegHorario _Col = new TRegHorario();
                 TQuery Sentencia = new TQuery(this._Transaccion.Conexion);
+                Sentencia.Selected(new TField("A", "Empresa"));
                 Sentencia.Selected(new TField("A", "HorarioID"));
                 Sentencia.Selected(new TField("A", "Descripcion"));
                 Sentencia.Selected(new TField("A", "UsuarioModifica"));
+                Sentencia.Selected(new TField("A", "FechaActualizacion"));
                 Sentencia.Selected(new TField("A", "Activo"));
+                Sentencia.Selected(new TField("A", "Area"));
+                Sentencia.Selected(new TField("A", "Departamento"));
                 Sentencia.From(new TFrom("PLMarca_Horario_Encabezado", "A", true));
-                // The filter compares TipoJornada with Cols.HorarioID, not HorarioID with it.
-                // Record_Load then reads Empresa, Area and other columns that this query does not
-                // select.
-                Sentencia.Where(new TField("A", "TipoJornada"), OperadoresFiltros.Igual, new TValue(Cols.HorarioID));
+                // The filter compares HorarioID with Cols.HorarioID.
+                // Record_Load then reads Empresa, Area and other columns, all of which this query
+                // selects.
+                Sentencia.Where(new TField("A", "HorarioID"), OperadoresFiltros.Igual, new TValue(Cols.HorarioID));
                 if (Sentencia.Open())
                 {
                     if (Sentencia.RowCount > 0)
