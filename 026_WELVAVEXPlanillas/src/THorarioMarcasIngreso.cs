@@ -54,8 +54,8 @@ namespace WELVAVEX.Planillas
 			{
 				bool vResult = true;
 				TDelete vQry = new TDelete(_Transaccion.Conexion);
-				vQry.Table = "PLMarca_Horario_Encabezado";
-				vQry.Where(new TField("HorarioID"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+				vQry.Table = "PLMarca_Registro_Marcas";
+				vQry.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 				vQry.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
 				if (!vQry.Execute())
 				{
@@ -184,9 +184,10 @@ namespace WELVAVEX.Planillas
 
 				if (vQry.Execute())
 				{
+					Clear();
+					ColsList = new List<TRegHorarioMarcasIngreso>();
 					vQry.Data.TableName = "Marcas";
-					// Clear is not called first, so this table lands at Tables[0] only when _Data
-					// holds no earlier table.
+					// Clear is called first, so this table lands at Tables[0].
 					_Data.Tables.Add(vQry.Data);
 					Record_Load_List();
 					return true;
@@ -238,22 +239,21 @@ namespace WELVAVEX.Planillas
 		}
 		/// <summary>
 		/// Returns MAX(RegistroID)+1, 1 when the table is empty or the query fails, and -1 on an
-		/// exception. For example, a maximum of 41 gives 42. The value goes through SMALLINT, so
-		/// ids above 32767 make the conversion fail.
+		/// exception. For example, a maximum of 41 gives 42. The value goes through INT.
 		/// </summary>
 		private int Next_Identity()
 		{
 			try
 			{
 				TQuery vQry = new TQuery(_Transaccion.Conexion);
-				vQry.Selected(new TMax(new TField("CONVERT(SMALLINT, A.RegistroID)"), "Maximo"));
+				vQry.Selected(new TMax(new TField("CONVERT(INT, A.RegistroID)"), "Maximo"));
 				vQry.From(new TFrom("PLMarca_Registro_Marcas", "A", true));
 				if (vQry.Open())
 				{
 					if (vQry.Data.Rows[0]["Maximo"] == DBNull.Value)
 						return 1;
 					else
-						return vQry.Data.Rows[0].Field<Int16>("Maximo") + 1;
+						return vQry.Data.Rows[0].Field<int>("Maximo") + 1;
 				}
 				else
 					return 1;
