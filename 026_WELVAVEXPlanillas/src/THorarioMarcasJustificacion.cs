@@ -132,12 +132,15 @@ namespace WELVAVEX.Planillas
 				TRegHorario vCol = new TRegHorario();
 
 				TQuery vQry = new TQuery(_Transaccion.Conexion);
-				vQry.Selected(new TField("A", "HorarioID"));
-				vQry.Selected(new TField("A", "Descripcion"));
-				vQry.Selected(new TField("A", "UsuarioModifica"));
-				vQry.Selected(new TField("A", "Activo"));
-				vQry.From(new TFrom("PLMarca_Horario_Encabezado", "A", true));
-				vQry.Where(new TField("A", "TipoJornada"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+				vQry.Selected(new TField("A", "Empresa"));
+				vQry.Selected(new TField("A", "Mes"));
+				vQry.Selected(new TField("A", "Semana"));
+				vQry.Selected(new TField("A", "FechaRevision"));
+				vQry.Selected(new TField("A", "FechaJustificacion"));
+				vQry.Selected(new TField("A", "Usuario"));
+				vQry.Selected(new TField("A", "Estado"));
+				vQry.From(new TFrom("PLMarca_Justificacion_Horario_Encabezado", "A", true));
+				vQry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
 				if (vQry.Open())
 				{
 					if (vQry.RowCount > 0)
@@ -220,12 +223,13 @@ namespace WELVAVEX.Planillas
 
 				TQuery vQry = new TQuery(_Transaccion.Conexion);
 				vQry.Selected(new TField("A", "Empresa"));
-				vQry.Selected(new TField("A", "HorarioID"));
-				vQry.Selected(new TField("A", "Descripcion"));
-				vQry.Selected(new TField("A", "UsuarioModifica"));
-				vQry.Selected(new TField("A", "FechaActualizacion"));
-				vQry.Selected(new TField("A", "Activo"));
-				vQry.From(new TFrom("PLMarca_Horario_Encabezado", "A", true));
+				vQry.Selected(new TField("A", "Mes"));
+				vQry.Selected(new TField("A", "Semana"));
+				vQry.Selected(new TField("A", "FechaRevision"));
+				vQry.Selected(new TField("A", "FechaJustificacion"));
+				vQry.Selected(new TField("A", "Usuario"));
+				vQry.Selected(new TField("A", "Estado"));
+				vQry.From(new TFrom("PLMarca_Justificacion_Horario_Encabezado", "A", true));
 				if (vQry.Open())
 				{
 					if (vQry.RowCount > 0)
@@ -279,10 +283,10 @@ namespace WELVAVEX.Planillas
 			Cols.Empresa			= pItem.Field<int>("Empresa");
 			Cols.Mes				= pItem.Field<int>("Mes");
 			Cols.Semana				= pItem.Field<int>("Semana");
-			// The date fields are read from columns named HorarioID and Descripcion. The DataTable
+			// The date fields are read from columns named FechaRevision and FechaJustificacion. The DataTable
 			// passed in must have those columns, holding DateTime values.
-			Cols.FechaRevision	= pItem.Field<DateTime>("HorarioID");
-			Cols.FechaAplicacion	= pItem.Field<DateTime>("Descripcion");
+			Cols.FechaRevision	= pItem.Field<DateTime>("FechaRevision");
+			Cols.FechaAplicacion	= pItem.Field<DateTime>("FechaJustificacion");
 			// Field<int> throws if Usuario is missing from the table or holds null.
 			Cols.Usuario			= pItem.Field<int>("Usuario");
 			Cols.Estado				= pItem.Field<string>("Estado");
