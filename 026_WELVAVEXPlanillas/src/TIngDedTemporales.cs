@@ -298,6 +298,7 @@ namespace WELVAVEX.Planillas
                 sSQL.Selected(new TField("A", "Usuario_Modifica"));
                 sSQL.Selected(new TField("A", "Usuario_Fecha_Actualiza"));                
                 sSQL.Selected(new TValue("", "NomCompleto"));
+                sSQL.Selected(new TValue("", "NomIngreso"));
                 sSQL.Selected(new TValue(-1,"IdGrid"));
                 sSQL.Selected(new TValue("","NombreGrid"));
                 sSQL.From(new TFrom("Pl_IngDedTemporales", "A", true));
