@@ -90,10 +90,11 @@ namespace WELVAVEX.Planillas
                 TCase tCase = new TCase(new TField("id"), new TValue(0));
                 tCase.AddWhen(new TField("id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id), new TValue(1));
                 tUpdate.Table = "PL_Ingresos_Deducciones";
-                // The only filter is the company, so this sets the same Excluido_CS value on every
-                // concept of that company, whatever its Id or type.
+                // The filter is the company and the concept Id, so this sets the Excluido_CS value
+                // only on that concept of the company.
                 tUpdate.SetValue("Excluido_CS", new TValue(this.Cols.Excluido_CS));
                 tUpdate.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
+                tUpdate.Where(new TField("Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
                 if (!tUpdate.Execute())
                 {
                     Metodos.Save_Msg(this, tUpdate.MSG_Error, "Modificar_ExculidoCS");
@@ -216,6 +217,7 @@ namespace WELVAVEX.Planillas
                 // insert, so after a successful save the caller can read the assigned Id from
                 // Cols.Id.
                 this.Cols.Id = Next_Identity();
+                if (this.Cols.Id == -1) return false;
                 tInsert.Table = "PL_Ingresos_Deducciones";
                 tInsert.Into("Empresa", new TValue(this.Cols.Empresa));
                 tInsert.Into("Id", new TValue(this.Cols.Id));
@@ -420,10 +422,11 @@ namespace WELVAVEX.Planillas
         }
 
         /// <summary>
-        /// Appends one record to ColsList for each row of the first table in _Data.
+        /// Fills ColsList with one record for each row of the first table in _Data.
         /// </summary>
         private void Record_Load_List()
         {
+            this.ColsList = new List<TRegIngresosDeducciones>();
             foreach (DataRow item in base._Data.Tables[0].Rows)
             {
                 TRegIngresosDeducciones dCols = new TRegIngresosDeducciones();
@@ -473,7 +476,7 @@ namespace WELVAVEX.Planillas
             Cols.Anos_Minimos = pItem.Field<Int32>("Anos_Minimos");
             // Only the query in IngresosDeduccionesConsulta returns a Monto column. Rows from the
             // other queries get 0 here, so Monto is meaningful only after that method.
-            Cols.Monto = pItem.Table.Columns.Contains("Monto") == true ? pItem.Field<Decimal>("Monto") : 0;
+            Cols.Monto = pItem.Table.Columns.Contains("Monto") == true ? (pItem.Field<Decimal?>("Monto") ?? 0) : 0;
             // The extra cost-centre columns fall back to 0 when the result table lacks them. This
             // keeps the row loader usable with queries that do not select those columns.
             Cols.Centro_Costo2 = pItem.Table.Columns.Contains("Centro_Costo2") == true ? pItem.Field<Int32>("Centro_Costo2") : 0;
@@ -502,6 +505,7 @@ namespace WELVAVEX.Planillas
                     // The result table gets its own name before it is added to _Data, so it can
                     // sit in the DataSet beside the table a query adds.
                     tStoreProcedure.Data.TableName = "Consecutivo";
+                    if (base._Data.Tables.Contains("Consecutivo")) base._Data.Tables.Remove("Consecutivo");
                     base._Data.Tables.Add(tStoreProcedure.Data);
                     // The next number is read from the first column of the first row of the
                     // procedure's result.
