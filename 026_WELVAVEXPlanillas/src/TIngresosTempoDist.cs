@@ -435,13 +435,6 @@ namespace WELVAVEX.Planillas
 				_Query.From(_JOfic);
 
 				_Query.Where(new TField("IT", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
-				// Area, Depto, Seccion and oficina are required to be null here. The joins match
-				// on these same columns, so a row kept by this filter cannot match any unit row on
-				// them.
-				_Query.Where(new TField("IT", "Area"), OperadoresFiltros.EsNulo, null);
-				_Query.Where(new TField("IT", "Depto"), OperadoresFiltros.EsNulo, null);
-				_Query.Where(new TField("IT", "Seccion"), OperadoresFiltros.EsNulo, null);
-				_Query.Where(new TField("IT", "oficina"), OperadoresFiltros.EsNulo, null);
 				_Query.Where(new TField("IT", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 				_Query.Where(new TField("IT", "Ingreso"), OperadoresFiltros.Igual, new TValue(Cols.Ingreso));
 				_Query.Where(new TField("IT", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
