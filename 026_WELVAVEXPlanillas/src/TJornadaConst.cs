@@ -112,9 +112,9 @@ namespace WELVAVEX.Planillas
 			
 			Cols = new TRegJornadaConst();
 			
-			// When the code is unknown or null, Cols becomes null rather than an empty record, and
+			// When the code is unknown or null, Cols becomes an empty record, and
 			// ListKey still returns true.
-			Cols = ColsList.Where(X => X.Valor == pValor).FirstOrDefault();
+			Cols = ColsList.Where(X => X.Valor == pValor).FirstOrDefault() ?? new TRegJornadaConst();
 
 		}
 
