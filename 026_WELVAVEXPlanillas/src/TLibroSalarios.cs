@@ -144,7 +144,12 @@ namespace WELVAVEX.Planillas
                     // the time of saving. A later change to the rate does not revalue rows already
                     // stored.
                     parametros.Cols.ID = 1;
-                    parametros.ListKey();
+                    if (!parametros.ListKey())
+                    {
+                        WELVAVEX.Mensajes.Metodos.Save_Msg(this, "No se pudo obtener el tipo de cambio", "Modificar");
+                        this.MsgError = "No se pudo obtener el tipo de cambio";
+                        return false;
+                    }
 
                     tipoCambio = parametros.Cols.Tipo_Cambio;
 
@@ -342,7 +347,12 @@ namespace WELVAVEX.Planillas
                     decimal tipoCambio = 0.00M;
                     WELVAVEX.Planillas.TParametrosGenerales parametros = new TParametrosGenerales(this._Transaccion.Conexion);
                     parametros.Cols.ID = 1;
-                    parametros.ListKey();
+                    if (!parametros.ListKey())
+                    {
+                        WELVAVEX.Mensajes.Metodos.Save_Msg(this, "No se pudo obtener el tipo de cambio", "Guardar");
+                        this.MsgError = "No se pudo obtener el tipo de cambio";
+                        return false;
+                    }
 
                     tipoCambio = parametros.Cols.Tipo_Cambio;
 
