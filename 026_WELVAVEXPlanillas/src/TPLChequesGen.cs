@@ -460,6 +460,7 @@ namespace WELVAVEX.Planillas
                     // clears it, but if this runs after them, Tables[0] still holds the query
                     // rows.
                     clsSp.Data.TableName = "Consecutivo";
+                    if (base._Data.Tables.Contains("Consecutivo")) base._Data.Tables.Remove("Consecutivo");
                     base._Data.Tables.Add(clsSp.Data);
                     // The first column of the first row is taken as the value. An empty result
                     // throws IndexOutOfRange, which is caught and turned into -1.
