@@ -394,10 +394,9 @@ namespace WELVAVEX.Planillas
 
                 if (Script.Execute())
                 {
-                    // The result table is renamed and added to _Data without clearing it first. If
-                    // _Data already holds a table, Tables[0] keeps pointing at the older one.
-                    // Adding a second table with the same name "Consecutivo" to the same DataSet
-                    // throws, which the catch block turns into -1.
+                    // The previous result set is cleared before the result table is renamed and
+                    // added to _Data, so Tables[0] holds this call's rows.
+                    Clear();
                     Script.Data.TableName = "Consecutivo";
                     _Data.Tables.Add(Script.Data);
                     // If the procedure returns no rows, Rows[0] throws and the method returns -1.
