@@ -438,9 +438,11 @@ namespace WELVAVEX.Planillas
 
                 if (sp.Execute())
                 {
-                    // The result table is added to _Data under the name "Consecutivo" without
-                    // clearing _Data first.
+                    // The result table is added to _Data under the name "Consecutivo", replacing any
+                    // earlier table of that name, without clearing the rest of _Data first.
                     sp.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(sp.Data);
                     result = sp.Data.Rows[0].Field<int>(0);
                 }
