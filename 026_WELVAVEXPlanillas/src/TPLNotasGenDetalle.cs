@@ -412,6 +412,10 @@ namespace WELVAVEX.Planillas
                     // The result table is renamed and added after Tables[0], so code reading
                     // Tables[0] is not affected.
                     pSP.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(pSP.Data);
                     result = pSP.Data.Rows[0].Field<int>(0);
                 }
