@@ -154,6 +154,7 @@ namespace WELVAVEX.Planillas
                 cInsert.Into("CantidadAnos", new TValue(cols.CantidadAnos));
                 cInsert.Into("CorreoSalida", new TValue(cols.CorreoSalida));
                 cInsert.Into("CorreoAsunto", new TValue(cols.CorreoAsunto));
+                cInsert.Into("CorreoDestinatarioEnvios", new TValue(cols.CorreoDestinatarioEnvios));
                 cInsert.Into("RutaAplicacion", new TValue(cols.RutaAplicacion));
                 cInsert.Into("Dias_Anular", new TValue(cols.DiasAnular));
                 cInsert.Into("Fecha_Actualizacion", new TGetDate());
@@ -190,6 +191,7 @@ namespace WELVAVEX.Planillas
                 cUpdate.SetValue("CantidadAnos", new TValue(cols.CantidadAnos));
                 cUpdate.SetValue("CorreoSalida", new TValue(cols.CorreoSalida));
                 cUpdate.SetValue("CorreoAsunto", new TValue(cols.CorreoAsunto));
+                cUpdate.SetValue("CorreoDestinatarioEnvios", new TValue(cols.CorreoDestinatarioEnvios));
                 cUpdate.SetValue("RutaAplicacion", new TValue(cols.RutaAplicacion));
                 cUpdate.SetValue("Dias_Anular", new TValue(cols.DiasAnular));
                 cUpdate.SetValue("Fecha_Actualizacion", new TGetDate());
