@@ -708,6 +708,8 @@ namespace WELVAVEX.Planillas
 				if (sp.Execute())
 				{
 					sp.Data.TableName = "Consecutivo";
+					if (_Data.Tables.Contains("Consecutivo"))
+						_Data.Tables.Remove("Consecutivo");
 					// The result table is kept in _Data under the name Consecutivo alongside any
 					// table already loaded.
 					_Data.Tables.Add(sp.Data);
