@@ -738,6 +738,8 @@ namespace WELVAVEX.Planillas
                     // The result table is named and kept in _Data alongside any loaded data,
                     // instead of being discarded.
                     q.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(q.Data);                    
                     // An empty result set makes Rows[0] throw, and the catch then returns -1. A
                     // non-int first column also throws and returns -1.
