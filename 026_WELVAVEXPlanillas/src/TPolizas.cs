@@ -95,9 +95,13 @@ namespace WELVAVEX.Planillas
             {
                 bool res = true;
                 TInsert pM = new TInsert(base._Transaccion.Conexion);
-                // Next_Identity returns -1 when it fails, and this line does not check for that,
-                // so -1 would be written as the id.
+                // Next_Identity returns -1 when it fails, and the insert is not attempted in that
+                // case.
                 Cols.id = Next_Identity();
+                if (Cols.id == -1)
+                {
+                    return false;
+                }
                 pM.Table = "Pl_Polizas";
                 pM.Into("Empresa", new TValue(Cols.Empresa));
                 pM.Into("id", new TValue(Cols.id));
@@ -312,6 +316,10 @@ namespace WELVAVEX.Planillas
                 else
                 {
                     pSP.Data.TableName = "Consecutivo";
+                    if (base._Data.Tables.Contains("Consecutivo"))
+                    {
+                        base._Data.Tables.Remove("Consecutivo");
+                    }
                     base._Data.Tables.Add(pSP.Data);
                     result = pSP.Data.Rows[0].Field<int>(0);
                 }
