@@ -320,6 +320,10 @@ namespace WELVAVEX.Planillas
                     // The result table is kept in _Data under the name Consecutivo, after whatever
                     // tables are already there.
                     sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(sql.Data);
                     result = sql.Data.Rows[0].Field<int>(0);
                 }
