@@ -173,6 +173,10 @@ namespace WELVAVEX.Planillas
                 // This overwrites any id already in Cols. On failure Next_Identity returns -1 and
                 // sets MsgError.
                 Cols.id = Next_Identity();
+                if (Cols.id == -1)
+                {
+                    return false;
+                }
                 sql.Table = ("PL_Provisiones");
                 sql.Into("Empresa", new TValue(Cols.Empresa));
                 sql.Into("id", new TValue(Cols.id));
@@ -357,6 +361,10 @@ namespace WELVAVEX.Planillas
                 if (sql.Execute())
                 {
                     sql.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(sql.Data);
                     // The first column of the first row is read as an int. A non-int result
                     // throws, and the catch block returns -1.
