@@ -286,7 +286,8 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
-            // Each row is appended to whatever ColsList already holds.
+            // ColsList is emptied first, then each row is appended to it.
+            ColsList.Clear();
             foreach (DataRow _Fila in _Data.Tables[0].Rows)
             {
                 TRegPuestos _TRegPuestos = new TRegPuestos();
@@ -344,6 +345,8 @@ namespace WELVAVEX.Planillas
                     // The procedure's result is kept in _Data under the name "Consecutivo".
                     // Because it is added after any query table, Tables[0] is left as it was.
                     spMax.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(spMax.Data);
                     // Takes the first column of the first row. An empty result throws here, and
                     // the catch returns -1.
