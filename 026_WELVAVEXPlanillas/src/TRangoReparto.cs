@@ -251,7 +251,8 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
-            // Rows are added after any entries already in ColsList.
+            // ColsList holds only the rows of the current result.
+            ColsList.Clear();
             foreach (DataRow _Fila in _Data.Tables[0].Rows)
             {
                 TRegRangoReparto _TRegRangoReparto = new TRegRangoReparto();
@@ -303,6 +304,8 @@ namespace WELVAVEX.Planillas
                 if (spMax.Execute())
                 {
                     spMax.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(spMax.Data);
                     // An empty result set throws on Rows[0], and the catch turns that into -1.
                     _NextRec = (int)spMax.Data.Rows[0].Field<int>(0);
