@@ -279,6 +279,8 @@ namespace WELVAVEX.Planillas
                 if (spMax.Execute())
                 {
                     spMax.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                        _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(spMax.Data);
                     // If the procedure returns no rows, Rows[0] throws and the catch returns -1.
                     _NextRec = (int)spMax.Data.Rows[0].Field<int>(0);
