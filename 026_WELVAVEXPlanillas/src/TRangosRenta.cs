@@ -342,6 +342,8 @@ Cols.Consecutivo = pItem.Field<int>( "Consecutivo" );
                     // The result table is named before it is added to _Data, so it can later be
                     // found as "Consecutivo".
                     Qry.Data.TableName = "Consecutivo";
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                        this._Data.Tables.Remove("Consecutivo");
                     this._Data.Tables.Add(Qry.Data);
                     pCodigo = Qry.Data.Rows[0].Field<int>(0);
                 }
