@@ -172,9 +172,12 @@ namespace WELVAVEX.Planillas
 
                 TInsert s = new TInsert(_Transaccion.Conexion);
 
-                // A failed consecutive returns -1, and it is still inserted as the id, with no
-                // check before Execute.
+                // A failed consecutive returns -1, and the insert is not attempted.
                 Cols.id = Next_Identity();
+                if (Cols.id == -1)
+                {
+                    return false;
+                }
 
                 s.Table = "PL_Secciones";
                 s.Into("Empresa", new TValue(Cols.Empresa));
@@ -262,8 +265,8 @@ namespace WELVAVEX.Planillas
                         Clear();
                         _Data.Tables.Add(s.Data);
 
-                        // Rows are appended to ColsList without emptying it first, so repeated
-                        // calls on one instance accumulate entries.
+                        // ColsList is emptied first, so it holds only the rows of this call.
+                        ColsList.Clear();
                         Record_Load_List();
 
                         return true;
@@ -343,6 +346,10 @@ namespace WELVAVEX.Planillas
                 if (s.Execute())
                 {
                     s.Data.TableName = "Consecutivo";
+                    if (_Data.Tables.Contains("Consecutivo"))
+                    {
+                        _Data.Tables.Remove("Consecutivo");
+                    }
                     _Data.Tables.Add(s.Data);
                     resp = s.Data.Rows[0].Field<int>(0);
                 }
