@@ -24,8 +24,8 @@ namespace WELVAVEX.Planillas
         }
 
         /// <summary>
-        /// Looks up the code held in Cols.Valor. Cols is null afterwards when the code is neither
-        /// "M" nor "F", yet the method still returns true.
+        /// Looks up the code held in Cols.Valor. Cols is an empty record afterwards when the code is
+        /// neither "M" nor "F", and the method still returns true.
         /// </summary>
         public Boolean ListKey()
         {
@@ -63,6 +63,7 @@ namespace WELVAVEX.Planillas
         private void Record_Load_List()
         {
             TRegSexoConst mItem = new TRegSexoConst();
+            ColsList.Clear();
             
             mItem.Valor = "M";
             mItem.Descripcion = "Masculino";
@@ -75,13 +76,12 @@ namespace WELVAVEX.Planillas
 
         private void Record_Load(String pValor)
         {
-            // The lookup runs against the list, so the list is filled first, and it grows with
+            // The lookup runs against the list, so the list is filled first, and it is rebuilt on
             // each call.
             this.Record_Load_List();
             this.Cols = new TRegSexoConst();
-            // FirstOrDefault gives null when nothing matches, so this leaves Cols null instead of
-            // an empty record.
-            this.Cols = ColsList.Where(a => a.Valor == pValor).FirstOrDefault();
+            // FirstOrDefault gives null when nothing matches, so an empty record is kept instead.
+            this.Cols = ColsList.Where(a => a.Valor == pValor).FirstOrDefault() ?? new TRegSexoConst();
         }
 
         /// <summary>
