@@ -334,7 +334,7 @@ namespace WELVAVEX.Planillas
                 }
                 else
                 {
-                    mQry.Where(new TField("A", "Empleado"), OperadoresFiltros.Is, null);
+                    //Si no me indica que mande filtro, no mando nada
                 }
 
                 //Si no me indica que mande filtro, no mando nada
@@ -355,7 +355,7 @@ namespace WELVAVEX.Planillas
                 }
                 else
                 {
-                    mQry.Where(new TField("A", "Linea"), OperadoresFiltros.Is, null);
+                    //Si no me indica que mande filtro, no mando nada
                 }
 
                 // Ordering uses the computed column alias, so results come out alphabetically by
@@ -468,10 +468,9 @@ namespace WELVAVEX.Planillas
             mQry.Selected(new TMax(new TField("A", "Linea"), "Maximo"));
             mQry.From(new TFrom("Pl_Sicere", "A", true));
             mQry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
-            mQry.Where(new TField("A", "Empleado"), OperadoresFiltros.Is, null);
+            mQry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(this.Cols.Empleado));
             mQry.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(this.Cols.Ano));
             mQry.Where(new TField("A", "Mes"), OperadoresFiltros.Igual, new TValue(this.Cols.Mes));
-            mQry.Where(new TField("A", "Linea"), OperadoresFiltros.Is, null);
 
             if (mQry.Open())
             {
