@@ -233,8 +233,7 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(Sql.Data);
-                        // Rows are appended to ColsList and the list is never cleared, so calling
-                        // this twice on one instance duplicates the results.
+                        // ColsList is cleared and then filled with the rows of this query.
                         Record_Load_List();
                         return true;
                     }
@@ -320,6 +319,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow Row in _Data.Tables[0].Rows)
             {
                 TRegTablaLiquidacion Rec = new TRegTablaLiquidacion();
