@@ -54,11 +54,13 @@ namespace WELVAVEX.Planillas
 
         /// <summary>
         /// One Rec is reused for every entry, and Record_Col copies it into a new object each time,
-        /// so the entries do not share state. Each call appends another five entries.
+        /// so the entries do not share state. ColsList is emptied first, so each call leaves the
+        /// five entries once.
         /// </summary>
         private void Record_Load_List()
         {
             TRegTipoCedulaConst Rec = new TRegTipoCedulaConst();
+            ColsList.Clear();
 Rec.Valor = 0;
 Rec.Descripcion = "Nacional";
 ColsList.Add(Record_Col(Rec));
@@ -82,15 +84,16 @@ ColsList.Add(Record_Col(Rec));
         {
             Record_Load_List();
             Cols = new TRegTipoCedulaConst();
-            Cols = ColsList.Where(a => a.Valor == pValor).FirstOrDefault();
+            TRegTipoCedulaConst Found = ColsList.Where(a => a.Valor == pValor).FirstOrDefault();
+            Cols = Found == null ? null : Record_Col(Found);
         }
 
         private TRegTipoCedulaConst Record_Col(TRegTipoCedulaConst pItem)
         {
-            Cols = new TRegTipoCedulaConst();
-            Cols.Valor = pItem.Valor;
-            Cols.Descripcion = pItem.Descripcion;
-            return Cols;
+            TRegTipoCedulaConst Item = new TRegTipoCedulaConst();
+            Item.Valor = pItem.Valor;
+            Item.Descripcion = pItem.Descripcion;
+            return Item;
         }
     }
 }
