@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
+using System.Globalization;
 using System.Linq;
 
 namespace WELVAVEX.Planillas
@@ -34,10 +35,10 @@ namespace WELVAVEX.Planillas
                 Sql.SetValue("Descripcion", new TValue(Cols.Descripcion));
                 Sql.SetValue("Jornada", new TValue(Cols.Jornada));
                 // HorasPeriodo and DiasPeriodo are sent as text produced by ToString with the
-                // current culture. A comma decimal separator, as in 7,5, may fail to convert to a
-                // numeric column.
-                Sql.SetValue("HorasPeriodo", new TValue(Cols.HorasPeriodo.ToString()));
-                Sql.SetValue("DiasPeriodo", new TValue(Cols.DiasPeriodo.ToString()));
+                // invariant culture, so the decimal separator is always a point, as in 7.5, and
+                // converts to a numeric column.
+                Sql.SetValue("HorasPeriodo", new TValue(Cols.HorasPeriodo.ToString(CultureInfo.InvariantCulture)));
+                Sql.SetValue("DiasPeriodo", new TValue(Cols.DiasPeriodo.ToString(CultureInfo.InvariantCulture)));
                 Sql.SetValue("tipoJornada", new TValue(Cols.tipoJornada));
                 Sql.SetValue("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
                 Sql.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
@@ -150,8 +151,8 @@ namespace WELVAVEX.Planillas
                 Sql.Table = "PL_TipoJornada";
                 Sql.Into("Descripcion", new TValue(Cols.Descripcion));
                 Sql.Into("Jornada", new TValue(Cols.Jornada));
-                Sql.Into("HorasPeriodo", new TValue(Cols.HorasPeriodo.ToString()));
-                Sql.Into("DiasPeriodo", new TValue(Cols.DiasPeriodo.ToString()));
+                Sql.Into("HorasPeriodo", new TValue(Cols.HorasPeriodo.ToString(CultureInfo.InvariantCulture)));
+                Sql.Into("DiasPeriodo", new TValue(Cols.DiasPeriodo.ToString(CultureInfo.InvariantCulture)));
                 Sql.Into("tipoJornada", new TValue(Cols.tipoJornada));
                 Sql.Into("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
                 Sql.Into("Usuario_Fecha_Actualiza", new TGetDate());
