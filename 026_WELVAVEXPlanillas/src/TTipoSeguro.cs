@@ -194,8 +194,8 @@ namespace WELVAVEX.Planillas
 						_Eof = false;
 						this.Clear();
 						this._Data.Tables.Add(SQl.Data);
-						// Rows are appended to ColsList without clearing it, so repeated calls
-						// accumulate results.
+						// ColsList is emptied first so it holds only the rows of this call.
+						this.ColsList.Clear();
 						Record_Load_List();
 						return true;
 					}
@@ -273,8 +273,10 @@ namespace WELVAVEX.Planillas
 				SQl.SpName = "PL_Consecutivo";
 				if (SQl.Execute())
 				{
-					// The result table is added to _Data without clearing it, so a table named
-					// Consecutivo may already be there.
+					// A table named Consecutivo left by an earlier call is removed before the new
+					// result is added.
+					if (this._Data.Tables.Contains("Consecutivo"))
+						this._Data.Tables.Remove("Consecutivo");
 					SQl.Data.TableName = "Consecutivo";
 					this._Data.Tables.Add(SQl.Data);
 					// An empty result set throws here and is caught, giving -1.
