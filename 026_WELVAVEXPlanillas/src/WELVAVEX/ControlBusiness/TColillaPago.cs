@@ -50,8 +50,8 @@ namespace WELVAVEX.ControlBusiness
                 TJoin joinCategoria = new TJoin(TTipoJoin.LeftOuter, "pl_categoria", "C");
                 joinCategoria.Where(new TField("C", "id"), OperadoresFiltros.Igual, new TField("I", "categoria"));
 
-                // Left outer joins keep the employee row when a lookup is missing, but the Trim
-                // calls below then fail on the null description and the method returns false.
+                // Left outer joins keep the employee row when a lookup is missing; its null
+                // description is taken as empty below.
                 TJoin joinTipoPlanilla = new TJoin(TTipoJoin.LeftOuter, "PL_TipoPlanilla", "T");
                 joinTipoPlanilla.Where(new TField("T", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 joinTipoPlanilla.Where(new TField("T", "tipoplanilla"), OperadoresFiltros.Igual, new TField("I", "TipoPlanilla"));
@@ -115,13 +115,13 @@ namespace WELVAVEX.ControlBusiness
                         cols.Nombre = qry.Data.Rows[0].Field<string>("Nombre").Trim();
                         cols.Apellido1 = qry.Data.Rows[0].Field<string>("Apellido1").Trim();
                         cols.Apellido2 = qry.Data.Rows[0].Field<string>("Apellido2").Trim();
-                        // Joins area, department, office and section as "A - D - O - S"; any null
-                        // description throws here.
-                        cols.Ubicacion = qry.Data.Rows[0].Field<string>("Area").Trim() + " - " + qry.Data.Rows[0].Field<string>("Departamento").Trim() + " - " + qry.Data.Rows[0].Field<string>("Oficina").Trim() + " - " + qry.Data.Rows[0].Field<string>("seccion").Trim();
+                        // Joins area, department, office and section as "A - D - O - S"; a null
+                        // description is shown as empty.
+                        cols.Ubicacion = (qry.Data.Rows[0].Field<string>("Area") ?? "").Trim() + " - " + (qry.Data.Rows[0].Field<string>("Departamento") ?? "").Trim() + " - " + (qry.Data.Rows[0].Field<string>("Oficina") ?? "").Trim() + " - " + (qry.Data.Rows[0].Field<string>("seccion") ?? "").Trim();
                         cols.SalarioBruto = qry.Data.Rows[0].Field<decimal>("SalarioBase");
                         cols.SalarioporHora = qry.Data.Rows[0].Field<decimal>("SalHora");
                         cols.Profesion = qry.Data.Rows[0].Field<string>("profesion");
-                        cols.Puesto = qry.Data.Rows[0].Field<string>("Puesto").Trim();
+                        cols.Puesto = (qry.Data.Rows[0].Field<string>("Puesto") ?? "").Trim();
                         cols.DiasVac = qry.Data.Rows[0].Field<decimal>("diasvac");
                         cols.Jornada = qry.Data.Rows[0].Field<string>("Jornada");
                         cols.EmpresaEncabezado = qry.Data.Rows[0].Field<string>("EmpresaNombre");
