@@ -109,8 +109,9 @@ namespace WELVAVEX.RH
                         // result in Record_Load_List.
                         Clear();
                         _Data.Tables.Add(qry.Data);
-                        // ColsList is not cleared here, so repeated calls append to earlier
+                        // ColsList is replaced here, so repeated calls do not append to earlier
                         // results.
+                        ColsList = new List<TRegAreaEmpresa>();
                         this.Record_Load_List();
                         return true;
                     }
