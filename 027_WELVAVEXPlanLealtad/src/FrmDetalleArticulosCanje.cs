@@ -337,7 +337,10 @@ namespace WELVAVEX.PlanLealtad
                     {
                         // The image is downloaded synchronously on every repaint of the row. Any
                         // failure falls back to the placeholder picture.
-                        e.Graphics.DrawImage(System.Drawing.Image.FromStream(System.Net.WebRequest.Create(_Archivo_Url).GetResponse().GetResponseStream()), _ItemRectangle);
+                        using (System.Net.WebResponse _Respuesta = System.Net.WebRequest.Create(_Archivo_Url).GetResponse())
+                        using (System.IO.Stream _Flujo = _Respuesta.GetResponseStream())
+                        using (System.Drawing.Image _Imagen = System.Drawing.Image.FromStream(_Flujo))
+                            e.Graphics.DrawImage(_Imagen, _ItemRectangle);
                     }
                     catch
                     {
