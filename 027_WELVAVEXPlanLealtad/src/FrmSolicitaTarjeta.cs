@@ -199,23 +199,21 @@ public partial class FrmSolicitaTarjeta : Form
                                             _tarjeta.Socio_Id = _Datos_Socio.Datos.Socio_Id;
                                             _tarjeta.Socio_Nombre = _Datos_Socio.Datos.Socio_Nombre;
                                             _tarjeta.Tarjeta_Disponible = _Datos_Socio.Datos.Tarjetas[I].Tarjeta_Disponible;
-                                            // Accumulated amount and wallet values are not read
-                                            // from the service for the main card; they start at
-                                            // zero.
+                                            // The accumulated amount is not read from the service
+                                            // for the main card; it starts at zero.
                                             _tarjeta.Acumulado_24H = 0;
                                             _tarjeta.Tarjeta_Aplica_Validacion_Edad = _Datos_Socio.Datos.Tarjetas[I].Tarjeta_Aplica_Validacion_Edad;
                                             _tarjeta.Tarjeta_Edad_Minima_Permitida = _Datos_Socio.Datos.Tarjetas[I].Tarjeta_Edad_Minima_Permitida;
-                                            _tarjeta.Acumula_FP_Monedero = 0;
-                                            _tarjeta.Monto_Minimo_Canje_FP_Monedero = 0;
+                                            _tarjeta.Acumula_FP_Monedero = _Datos_Socio.Datos.Tarjetas[I].Acumula_FP_Monedero;
+                                            _tarjeta.Monto_Minimo_Canje_FP_Monedero = _Datos_Socio.Datos.Tarjetas[I].Monto_Minimo_Canje_FP_Monedero;
                                             _tarjeta.Cupon_Descripcion = "";
                                             _tarjeta.Msg_Error = "";
                                             break;
                                         }
                                     }
-                                    // Runs only when cards exist but none is flagged main. Unlike
+                                    // Runs only when cards exist but none is flagged main. Like
                                     // the main-card branch, it copies the wallet accrual and
-                                    // minimum redemption amount from the service instead of
-                                    // zeroing them.
+                                    // minimum redemption amount from the service.
                                     if (!Tarjeta_Encontrada && Encontrado)
                                     {
                                         // Starts from a fresh model so nothing set earlier in this
