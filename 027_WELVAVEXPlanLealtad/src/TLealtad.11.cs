@@ -30,12 +30,12 @@ namespace WELVAVEX.PlanLealtad
             try
             {
                 string pJson = "{" +
-                    "\"pConexion\":\"" + pToken + "\"," +
+                    "\"pConexion\":" + JsonConvert.ToString(pToken ?? "") + "," +
                     "\"pEmp_Id\":\"" + pEmp_Id + "\"," +
                     "\"pTarjeta\":\"" + pTarjeta_Enc + "\"," +
                     "\"pFactura\":\"" + pFactura + "\"," +
-                    "\"pTerminal_Id\":\"" + pTerminal + "\"," +
-                    "\"pUsuario\":\"" + pUsuario + "\"," +
+                    "\"pTerminal_Id\":" + JsonConvert.ToString(pTerminal ?? "") + "," +
+                    "\"pUsuario\":" + JsonConvert.ToString(pUsuario ?? "") + "," +
                     "\"pNombre\":\"" + "" + "\"," +
                     "\"pMonto_Recarga\":\"" + pMonto_Recarga + "\"," +
                     "\"pSuc_Id\":\"" + pSuc_Id + "\"," +
