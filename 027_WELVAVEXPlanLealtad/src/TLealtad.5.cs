@@ -79,7 +79,7 @@ namespace WELVAVEX.PlanLealtad
                                         resultado.Msg_Error = "";
                                     }
                                     else
-                                        resultado.Msg_Error = JSonObject.mensaje;
+                                        resultado.Msg_Error = (string)JSonObject["Mensaje"];
                                 }
                             }
                             else

@@ -78,7 +78,7 @@ namespace WELVAVEX.PlanLealtad.Tests
         [Fact]
         public void UnaTarjetaRechazada_DevuelveElMensajeDelServicio()
         {
-            // The refusal's text reaches the caller: Monedero_Acumular reads "Mensaje", Consulta_Tarjeta "mensaje".
+            // The refusal's text reaches the caller: Monedero_Acumular and Consulta_Tarjeta read "Mensaje".
             string vTarjeta = Tarjeta_Nueva();
             Assert.Equal("La tarjeta no fue encontrada", Acumular(_Api.Url, "SUMA", vTarjeta, 100m).Mensaje_Error);
             Assert.Equal("La tarjeta no fue encontrada", Consultar(_Api.Url, vTarjeta).Msg_Error);
