@@ -26,9 +26,8 @@ namespace WELVAVEX.PlanLealtad
             // This holds the raw body read from the service before it is parsed.
             string lResultado = "";
 
-            // Values are concatenated into the JSON body without escaping, so a quote or backslash
-            // in any text parameter, including the encrypted card and coupon, changes or breaks
-            // the body the service receives.
+            // Text values are escaped before being concatenated into the JSON body, including the
+            // encrypted card and coupon.
             string lTarjeta = "";
             string lCupon = "";
 
@@ -43,18 +42,18 @@ namespace WELVAVEX.PlanLealtad
             try
             {
                 //construye el json mapeando los parametros con los nombres que pide el ws
-                string lJson = "{\"pConexion\":\"" + pToken +
+                string lJson = "{\"pConexion\":\"" + EscaparJson(pToken) +
                     "\",\"pEmp_Id\":\"" + pEmp_Id +
-                    "\",\"pTipo_Operacion\":\"" + pTipo_Operacion +
+                    "\",\"pTipo_Operacion\":\"" + EscaparJson(pTipo_Operacion) +
                     "\",\"pPlan_Id\":\"" + pPlan_id +
                     "\",\"pTipo_Tarjeta\":\"" + pTipo_Tarjeta +
-                    "\",\"pTarjeta\":\"" + lTarjeta +
-                    "\",\"pCupon\":\"" + lCupon +
-                    "\",\"pFactura\":\"" + pFactura +
-                    "\",\"pDocumento\":\"" + pDocumento +
-                    "\",\"pArticulos\":\"" + pArticulos +
-                    "\",\"pFormas_Pago\":\"" + pFP +
-                    "\",\"pTerminal_Id\":\"" + pTerminal_id +
+                    "\",\"pTarjeta\":\"" + EscaparJson(lTarjeta) +
+                    "\",\"pCupon\":\"" + EscaparJson(lCupon) +
+                    "\",\"pFactura\":\"" + EscaparJson(pFactura) +
+                    "\",\"pDocumento\":\"" + EscaparJson(pDocumento) +
+                    "\",\"pArticulos\":\"" + EscaparJson(pArticulos) +
+                    "\",\"pFormas_Pago\":\"" + EscaparJson(pFP) +
+                    "\",\"pTerminal_Id\":\"" + EscaparJson(pTerminal_id) +
                     "\",\"pMonto\":\"" + pMonto +
                     "\",\"pUsuario_Id\":\"" + pUsuario_id +
                     "\",\"pTipo_Convenio\":\"" + pTipo_Convenio +
@@ -183,6 +182,13 @@ namespace WELVAVEX.PlanLealtad
 
             //regresa la respuesta
             return lRespuesta;
+        }
+
+        //escapa un texto para colocarlo dentro de comillas en el json
+        private static string EscaparJson(string pValor)
+        {
+            string lValor = JsonConvert.ToString(pValor ?? "");
+            return lValor.Substring(1, lValor.Length - 2);
         }
 
     }
