@@ -57,6 +57,10 @@ namespace WELVAVEX.PlanLealtad
 									Process.Start(text);
 									Wow64EnableWow64FsRedirection(ref oldvalue);
 								}
+								else
+								{
+									Process.Start(text);
+								}
 							}
 							else
 							{
@@ -87,6 +91,10 @@ namespace WELVAVEX.PlanLealtad
 									Process.Start(text);
 									Wow64EnableWow64FsRedirection(ref oldvalue);
 								}
+								else
+								{
+									Process.Start(text);
+								}
 							}
 							else
 							{
@@ -109,6 +117,10 @@ namespace WELVAVEX.PlanLealtad
 						{
 							Process.Start(text);
 							Wow64EnableWow64FsRedirection(ref oldvalue);
+						}
+						else
+						{
+							Process.Start(text);
 						}
 					}
 					else
