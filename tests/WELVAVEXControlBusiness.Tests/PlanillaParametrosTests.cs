@@ -120,6 +120,22 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void TipoPlanilla_ModificarNumNomina_AvanzaLaNominaDelTipoDeLaEmpresa()
+        {
+            Ejecutar("Delete From Pl_TipoPlanilla Where Empresa = @p0", Empresa + 5);
+            Assert.Equal("", new TPlanilla().TipoPlanilla_Guardar(_Llave, new TRegTipoPlanilla { Empresa = Empresa + 5, Descripcion = "Quincenal", Periodicidad = 2, Estado = "A",
+                FechaDesde = new DateTime(2024, 1, 1), FechaHasta = new DateTime(2024, 1, 15), Dias_Laborados = "LKMJV" }));
+            int vNomina = new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = Empresa + 5, TipoPlanilla = 1 }).NumNomina;
+
+            Assert.Equal("", new TPlanilla().TipoPlanilla_ModificarNumNomina(_Llave, new TRegTipoPlanilla { Empresa = Empresa + 5, TipoPlanilla = 1,
+                FechaDesde = new DateTime(2024, 1, 16), FechaHasta = new DateTime(2024, 1, 31) }));
+
+            TRegTipoPlanilla vLeido = new TPlanilla().TipoPlanilla_Consulta(_Llave, new TRegTipoPlanilla { Empresa = Empresa + 5, TipoPlanilla = 1 });
+            Assert.Equal(vNomina + 1, vLeido.NumNomina);
+            Assert.Equal(new DateTime(2024, 1, 16), vLeido.FechaDesde);
+        }
+
+        [Fact]
         public void TipoPlanilla_ConLlaveInvalida_NoGuarda()
         {
             Assert.Equal("Conexión inválida", new TPlanilla().TipoPlanilla_Guardar("llave-invalida", new TRegTipoPlanilla { Empresa = Empresa }));
