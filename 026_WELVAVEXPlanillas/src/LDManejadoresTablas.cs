@@ -345,7 +345,10 @@ namespace WELVAVEX.Planillas
 					q.Data.TableName = "Consecutivo";
 					// The sequence result is added to _Data as a table named "Consecutivo".
 					// ListKey and Listar call Clear before adding their own data, so they read
-					// their rows from Tables[0].
+					// their rows from Tables[0]. A "Consecutivo" table left by an earlier save is
+					// removed first, as a DataSet takes no two tables of one name.
+					if (_Data.Tables.Contains("Consecutivo"))
+						_Data.Tables.Remove("Consecutivo");
 					_Data.Tables.Add((q.Data));
 					// The new number is taken from the first column of the first row. An empty
 					// result throws, and the catch then turns that into -1.
