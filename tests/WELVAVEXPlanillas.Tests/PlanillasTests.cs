@@ -117,5 +117,42 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vRangos.ListKey());
             Assert.Equal(9m, vRangos.Cols.Dias);
         }
+
+        // A leave from 15 March to 10 May 2024 is one of April's, with its action's comment.
+        [Fact]
+        public void PermisoDeVariosMeses_SeListaEnElMesDelMedio()
+        {
+            var vConexion = Conexion();
+            foreach (string vTabla in new[] { "RH_Permisos", "RH_AccionPersonal" })
+            {
+                var vBorrar = new TDelete(vConexion) { Table = vTabla };
+                vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(26));
+                vBorrar.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(26004));
+                Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            }
+            var vPermiso = new TInsert(vConexion) { Table = "RH_Permisos" };
+            vPermiso.Into("Empresa", new TValue(26));
+            vPermiso.Into("Empleado", new TValue(26004));
+            vPermiso.Into("Numero", new TValue(1));
+            vPermiso.Into("Tipo", new TValue("PG"));
+            vPermiso.Into("Desde", new TValue("20240315"));
+            vPermiso.Into("Hasta", new TValue("20240510"));
+            vPermiso.Into("DiasAAplicar", new TValue(40m));
+            vPermiso.Into("Estado", new TValue("A"));
+            Assert.True(vPermiso.Execute(), vPermiso.MSG_Error);
+            var vAccion = new TInsert(vConexion) { Table = "RH_AccionPersonal" };
+            vAccion.Into("Empresa", new TValue(26));
+            vAccion.Into("Empleado", new TValue(26004));
+            vAccion.Into("Numero", new TValue(1));
+            vAccion.Into("Comentario", new TValue("permiso 26004"));
+            Assert.True(vAccion.Execute(), vAccion.MSG_Error);
+
+            var vDetalle = new TDetalleAccion(vConexion);
+
+            Assert.True(vDetalle.getDetallePermisoPorAnioyMes(26, 'A', "PG", 4, 2024));
+            TRegDetalleAccion vLeido = Assert.Single(vDetalle.colsList, d => d.Empleado == 26004);
+            Assert.Equal(40m, vLeido.DiasAplicar);
+            Assert.Equal("permiso 26004", vLeido.Comentario);
+        }
     }
 }
