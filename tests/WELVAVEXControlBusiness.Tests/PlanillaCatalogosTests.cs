@@ -96,6 +96,26 @@ namespace WELVAVEX.ControlBusiness.Tests
             Assert.Equal(200, new TPlanilla().CtasProvision_Consulta(_Llave, Empresa + 4, 1, 2, 3, 4, 5).CtaContable);
         }
 
+        // An office with no account saved for a provision still lists it: account -1, the provision's expense account shown.
+        [Fact]
+        public void CtasProvisionContables_ListaLaProvisionSinCuentaGuardada()
+        {
+            int vEmpresa = Empresa + 5;
+            Ejecutar("Delete From PL_CtasProvision Where Empresa = @p0", vEmpresa);
+            Ejecutar("Delete From PL_Oficinas Where Empresa = @p0", vEmpresa);
+            Ejecutar("Delete From PL_Provisiones Where Empresa = @p0", vEmpresa);
+            Ejecutar("Delete From Catalogo Where Empresa = @p0", vEmpresa);
+            Ejecutar("Insert Into Catalogo (Empresa, Cuenta, Nombre) Values (@p0, '5-01', 'Gasto vacaciones')", vEmpresa);
+            Ejecutar("Insert Into PL_Oficinas (Empresa, Area, Depto, Seccion, id, Descripcion) Values (@p0, 1, 2, 3, 4, 'Oficina')", vEmpresa);
+            Ejecutar("Insert Into PL_Provisiones (id, Descripcion, Empresa, Cuenta_Gasto) Select 7, 'Vacaciones', @p0, id From Catalogo Where Empresa = @p0", vEmpresa);
+
+            TRegCtasProvision vCuenta = Assert.Single(new TPlanilla().Listar_CtasProvisionContables(_Llave, vEmpresa, 1, 2, 3, 4));
+
+            Assert.Equal(7, vCuenta.Provision);
+            Assert.Equal(-1, vCuenta.CtaContable);
+            Assert.Equal("5-01", vCuenta.CtaContableStr);
+        }
+
         [Fact]
         public void IngresosTempoDist_ListGuardarReemplazaElRepartoDelEmpleado()
         {
