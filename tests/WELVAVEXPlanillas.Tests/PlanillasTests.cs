@@ -154,5 +154,36 @@ namespace WELVAVEX.Planillas.Tests
             Assert.Equal(40m, vLeido.DiasAplicar);
             Assert.Equal("permiso 26004", vLeido.Comentario);
         }
+
+        // Excluding one concept from the social-security base leaves the company's other concepts as they are.
+        [Fact]
+        public void IngresosDeducciones_ExcluidoCS_CambiaSoloElConceptoDado()
+        {
+            var vConexion = Conexion();
+            var vBorrar = new TDelete(vConexion) { Table = "PL_Ingresos_Deducciones" };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            foreach (int vId in new[] { 26101, 26102 })
+            {
+                var vInsert = new TInsert(vConexion) { Table = "PL_Ingresos_Deducciones" };
+                vInsert.Into("Empresa", new TValue(26));
+                vInsert.Into("Id", new TValue(vId));
+                vInsert.Into("Tipo", new TValue("I"));
+                vInsert.Into("Excluido_CS", new TValue(false));
+                Assert.True(vInsert.Execute(), vInsert.MSG_Error);
+            }
+
+            var vConceptos = new TIngresosDeducciones(vConexion);
+            vConceptos.Cols = new TRegIngresosDeducciones { Empresa = 26, Id = 26101, Tipo = "I", Excluido_CS = true };
+            Assert.True(vConceptos.Modificar_ExculidoCS(), vConceptos.MsgError);
+
+            var vQuery = new TQuery(Conexion());
+            vQuery.Selected(new TField("A", "Id"));
+            vQuery.Selected(new TField("A", "Excluido_CS"));
+            vQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", true));
+            vQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            Assert.True(vQuery.Open(), vQuery.MSG_Error);
+            Assert.Equal(new[] { 26101 }, vQuery.Data.Rows.Cast<DataRow>().Where(r => r.Field<bool>("Excluido_CS")).Select(r => r.Field<int>("Id")));
+        }
     }
 }
