@@ -296,21 +296,21 @@ namespace WELVAVEX.Planillas
 
 		/// <summary>
 		/// Same rule as the clock-in ids: the maximum plus one, 1 when the table is empty or the
-		/// query fails, and -1 on an exception. The SMALLINT conversion limits ids to 32767.
+		/// query fails, and -1 on an exception. The value goes through INT.
 		/// </summary>
 		private int Next_Identity()
 		{
 			try
 			{
 				TQuery vQry = new TQuery(_Transaccion.Conexion);
-				vQry.Selected(new TMax(new TField("CONVERT(SMALLINT, A.JustificacionID)"), "Maximo"));
+				vQry.Selected(new TMax(new TField("CONVERT(INT, A.JustificacionID)"), "Maximo"));
 				vQry.From(new TFrom("PLMarca_Justificacion_Horario_Encabezado", "A", true));
 				if (vQry.Open())
 				{
 					if (vQry.Data.Rows[0]["Maximo"] == DBNull.Value)
 						return 1;
 					else
-						return vQry.Data.Rows[0].Field<Int16>("Maximo") + 1;
+						return vQry.Data.Rows[0].Field<int>("Maximo") + 1;
 				}
 				else
 					return 1;
