@@ -185,5 +185,33 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vQuery.Open(), vQuery.MSG_Error);
             Assert.Equal(new[] { 26101 }, vQuery.Data.Rows.Cast<DataRow>().Where(r => r.Field<bool>("Excluido_CS")).Select(r => r.Field<int>("Id")));
         }
+
+        // A clock-in after record 40000 gets the next record number, not -1.
+        [Fact]
+        public void HorarioMarcasIngreso_Guardar_NumeraPasadoEl32767()
+        {
+            var vConexion = Conexion();
+            var vBorrar = new TDelete(vConexion) { Table = "PLMarca_Registro_Marcas" };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            var vInsert = new TInsert(vConexion) { Table = "PLMarca_Registro_Marcas" };
+            vInsert.Into("RegistroID", new TValue(40000));
+            vInsert.Into("Empresa", new TValue(26));
+            vInsert.Into("Empleado", new TValue(26004));
+            vInsert.Into("FechaMarca", new TValue(new DateTime(2024, 6, 3, 8, 0, 0)));
+            vInsert.Into("Dia", new TValue("1"));
+            Assert.True(vInsert.Execute(), vInsert.MSG_Error);
+
+            var vMarcas = new THorarioMarcasIngreso(vConexion);
+            vMarcas.Cols = new TRegHorarioMarcasIngreso { Empresa = 26, Empleado = 26004, Dia = "1" };
+            Assert.True(vMarcas.Guardar(), vMarcas.MsgError);
+
+            var vQuery = new TQuery(Conexion());
+            vQuery.Selected(new TField("A", "RegistroID"));
+            vQuery.From(new TFrom("PLMarca_Registro_Marcas", "A", true));
+            vQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(26));
+            Assert.True(vQuery.Open(), vQuery.MSG_Error);
+            Assert.True(vQuery.Data.Rows.Cast<DataRow>().Select(r => r.Field<int>("RegistroID")).OrderBy(i => i).Last() > 40000);
+        }
     }
 }
