@@ -603,8 +603,7 @@ namespace WELVAVEX.Planillas
 						this._Eof = false;
 						Clear();
 						_Data.Tables.Add(query.Data);
-						// Rows are appended to ColsList without emptying it first, so repeated
-						// calls on the same instance accumulate entries.
+						// ColsList is emptied first, so it holds only the rows of this call.
 						Record_Load_List();
 						return true;
 					}
@@ -640,6 +639,7 @@ namespace WELVAVEX.Planillas
 		/// </summary>
 		private void Record_Load_List()
 		{
+			ColsList.Clear();
 			foreach (DataRow Item in _Data.Tables[0].Rows)
 			{
 				TRegParametrosGenerales t = new TRegParametrosGenerales();
