@@ -591,11 +591,11 @@ namespace WELVAVEX.Planillas
         }
 
         /// <summary>
-        /// Appends one record per row of the first table to ColsList. It does not empty ColsList
-        /// first, so repeated loads accumulate.
+        /// Empties ColsList, then adds one record per row of the first table.
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow drItem in _Data.Tables[0].Rows)
             {
                 WELVAVEX.AccesoTablas.TRegParametrosPlanilla RegTemp = new WELVAVEX.AccesoTablas.TRegParametrosPlanilla();
