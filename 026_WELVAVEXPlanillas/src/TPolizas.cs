@@ -263,11 +263,11 @@ namespace WELVAVEX.Planillas
             this.Cols = Record_Col(base._Data.Tables[0].Rows[0]);
         }
         /// <summary>
-        /// Appends to ColsList without clearing it, so calling Listar twice on one instance
-        /// accumulates rows.
+        /// Empties ColsList first, so calling Listar twice on one instance keeps only the last rows.
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow Dr in base._Data.Tables[0].Rows)
             {
                 TRegPolizas pdata_reg = new TRegPolizas();
