@@ -14,8 +14,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         public TRegProvEmpleado Cols { get; set; }
         /// <summary>
-        /// Filled by Listar and appended to rather than cleared there, so rows from earlier Listar
-        /// calls on the same instance remain.
+        /// Filled by Listar, which empties it first.
         /// </summary>
         public List<TRegProvEmpleado> ColsList { get; set; }
         public TProvEmpleado(Acceso_Generico pConexion) : base(pConexion)
@@ -271,6 +270,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow dr in _Data.Tables[0].Rows)
             {
                 var row = new TRegProvEmpleado();
