@@ -14,7 +14,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         public TRegProvisiones Cols { get; set; }
         /// <summary>
-        /// Filled by Listar and appended to, not cleared there.
+        /// Filled by Listar, which empties it first.
         /// </summary>
         public List<TRegProvisiones> ColsList { get; set; }
         public TProvisiones(Acceso_Generico pConexion) : base(pConexion)
@@ -294,11 +294,12 @@ namespace WELVAVEX.Planillas
         }
 
         /// <summary>
-        /// Appends one distinct record per row of Tables[0]. When it finishes, Cols holds the last
-        /// row.
+        /// Empties ColsList, then adds one distinct record per row of Tables[0]. When it finishes,
+        /// Cols holds the last row.
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow dr in _Data.Tables[0].Rows)
             {
                 var row = new TRegProvisiones();
