@@ -229,6 +229,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow _Fila in _Data.Tables[0].Rows)
             {
                 TRegRangosEmbargo _TRegRangosEmbargo = new TRegRangosEmbargo();
