@@ -273,11 +273,12 @@ if (lqry.Open())
 
         #region "Metodos"
         /// <summary>
-        /// Appends to ColsList without clearing it first. Calling Listar twice on the same object
-        /// leaves duplicate rows in the list.
+        /// Empties ColsList first, so calling Listar twice on the same object leaves no duplicate
+        /// rows in the list.
         /// </summary>
         private void Record_Load_List()
         {
+            this.ColsList.Clear();
             foreach (DataRow item in this._Data.Tables[0].Rows)
             {
                 var newCol = new TRegRangosRenta();
