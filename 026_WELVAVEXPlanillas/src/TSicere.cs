@@ -372,8 +372,7 @@ namespace WELVAVEX.Planillas
                         this._Eof = false;
                         this.Clear();
                         this._Data.Tables.Add(mQry.Data);
-                        // Rows are appended to ColsList, and Cols is left holding the last row
-                        // read.
+                        // ColsList is filled anew, and Cols is left holding the last row read.
                         this.Record_Load_List();
                         return true;
                     }
@@ -409,6 +408,7 @@ namespace WELVAVEX.Planillas
        /// </summary>
        private void Record_Load_List()
        {        
+               this.ColsList.Clear();
                foreach (DataRow mItem in this._Data.Tables[0].Rows)
                {
                    TRegSicere mReg = new TRegSicere();
