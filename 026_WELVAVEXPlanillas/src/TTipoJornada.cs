@@ -207,8 +207,8 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(Sql.Data);
-                        // Appends to ColsList without clearing it first, so calling this again on
-                        // one instance duplicates the rows.
+                        // ColsList is emptied first, so calling this again on one instance does
+                        // not duplicate the rows.
                         Record_Load_List();
                         return true;
                     }
@@ -235,6 +235,7 @@ namespace WELVAVEX.Planillas
 
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow Row in _Data.Tables[0].Rows)
             {
                 TRegTipoJornada Rec = new TRegTipoJornada();
