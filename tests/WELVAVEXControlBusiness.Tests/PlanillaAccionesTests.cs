@@ -56,6 +56,25 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void ParametroAutogestion_InsertarED_GuardaYModificaElDestinatarioDeLosEnvios()
+        {
+            int vEmpresa = Empresa + 94;
+            Escalar("Delete From RH_Parametros_Autogestion Where Empresa = @p0", vEmpresa);
+            TRegParamAutogestion vParametro = new TRegParamAutogestion
+            {
+                Empresa = vEmpresa, ComentarioInicio = "Bienvenido", CantidadAnos = 2, CorreoSalida = "rrhh@example.com",
+                CorreoDestinatarioEnvios = "planillas@example.com", DiasAnular = 5, Buzones = new List<TRegParamAutogestion_Buzon>()
+            };
+
+            Assert.Equal("", new TPlanilla().Parametro_Autogestion_InsertarED(_Llave, vParametro));
+            Assert.Equal("planillas@example.com", new TPlanilla().Parametro_Autogestion_Consultar(_Llave, vEmpresa).CorreoDestinatarioEnvios);
+
+            vParametro.CorreoDestinatarioEnvios = "jefaturas@example.com";
+            Assert.Equal("", new TPlanilla().Parametro_Autogestion_InsertarED(_Llave, vParametro));
+            Assert.Equal("jefaturas@example.com", new TPlanilla().Parametro_Autogestion_Consultar(_Llave, vEmpresa).CorreoDestinatarioEnvios);
+        }
+
+        [Fact]
         public void BuzonEnviarEmail_EnviaLaSugerencia_AlDestinatario()
         {
             string vCarpeta = Path.Combine(Path.GetTempPath(), "smtp014a-" + Guid.NewGuid().ToString("N"));
