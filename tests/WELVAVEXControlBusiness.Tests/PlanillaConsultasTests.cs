@@ -79,6 +79,19 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void ColillaSalario_EmpleadoSinOficinaNiPuesto_TieneEncabezado()
+        {
+            int vEmpresa = Empresa + 8;
+            Empleado(vEmpresa);
+            Escalar("Update PL_Empleados Set Oficina = 0, Puesto = 0 Where Empresa = @p0 And Empleado = @p1", vEmpresa, _Dato);
+
+            TRegColilla vColilla = new TPlanilla().Consulta_InfoColilla(_Llave, vEmpresa, 1, _Dato, 1);
+            Assert.NotNull(vColilla);
+            Assert.Equal("Finanzas - Contabilidad -  - Planillas", vColilla.Ubicacion);
+            Assert.Equal("", vColilla.Puesto);
+        }
+
+        [Fact]
         public void Aguinaldo_DetalleMensualAcumuladoYPeriodos()
         {
             Empleado(Empresa + 1);
