@@ -112,6 +112,21 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void Sicere_GuardarNumeraLasLineasDelEmpleadoYListarSinEmpleadoLasMuestra()
+        {
+            Escalar("Delete From PL_Sicere Where Empresa = @p0", Empresa + 6);
+            int vEmpleado = Empleado(Empresa + 6, TipoPlanilla(Empresa + 6), 300000m);
+            TRegSicere vLinea = new TRegSicere { Empresa = Empresa + 6, Empleado = vEmpleado, Ano = 2024, Mes = 4, Salario = 300000m,
+                Desde = new DateTime(2024, 4, 1), Hasta = new DateTime(2024, 4, 30) };
+
+            Assert.Equal("1", new TPlanilla().Sicere_Guardar(_Llave, vLinea));
+            Assert.Equal("2", new TPlanilla().Sicere_Guardar(_Llave, vLinea));
+
+            List<TRegSicere> vLista = new TPlanilla().Sicere_Listar(_Llave, new ParamFilter { Empresa = Empresa + 6, Anno = 2024, Mes = 4 });
+            Assert.Equal(new[] { 1, 2 }, vLista.Select(l => l.Linea).OrderBy(l => l));
+        }
+
+        [Fact]
         public void Adelanto_TomaElPorcentajeDelTipoDePlanillaSobreElSalario()
         {
             int vTipo = TipoPlanilla(Empresa + 1);
