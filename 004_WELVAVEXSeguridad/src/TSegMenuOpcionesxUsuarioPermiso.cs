@@ -226,7 +226,7 @@ namespace WELVAVEX.Seguridad
 
         /// <summary>
         /// Same equality filter as ListKey except that Opcion_Fec_Actualiza is not compared.
-        /// Matching rows are appended to ColsList.
+        /// Matching rows replace the contents of ColsList.
         /// </summary>
         public bool Listar(ParamFilter pParam)
         {
@@ -378,11 +378,12 @@ namespace WELVAVEX.Seguridad
             }
         }
         /// <summary>
-        /// Appends one record per row of the first table in _Data. Callers run Clear first so that
-        /// table is the query just opened.
+        /// Empties ColsList, then adds one record per row of the first table in _Data. Callers run
+        /// Clear first so that table is the query just opened.
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow pItem in _Data.Tables[0].Rows)
             {
                 var pCols = new TRegSegMenuOpcionesxUsuarioPermiso();
