@@ -378,11 +378,12 @@ namespace WELVAVEX.Seguridad
             }
         }
         /// <summary>
-        /// Appends one record per row without emptying ColsList first, so calling a list method
-        /// twice on the same instance adds the second result to the first.
+        /// Empties ColsList, then adds one record per row, so a list method called twice on the
+        /// same instance holds only the second result.
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow item in _Data.Tables[0].Rows)
             {
                 TRegSegMenuOpcionesxUsuarioTemporal CampoLista = new TRegSegMenuOpcionesxUsuarioTemporal();
