@@ -188,8 +188,6 @@ namespace WELVAVEX.Seguridad
                         Clear();
                         _Data.Tables.Add(v.Data);
 
-                        // ColsList is appended to and not cleared here, so repeated calls
-                        // accumulate entries.
                         Record_Load_List();
                         return true;
                     }
@@ -213,6 +211,7 @@ namespace WELVAVEX.Seguridad
         /// </summary>
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow dr in _Data.Tables[0].Rows)
             {
                 TRegSegMenuxRol row = new TRegSegMenuxRol();
