@@ -140,8 +140,7 @@ namespace WELVAVEX.Seguridad
         }
 
         /// <summary>
-        /// Each successful call appends to ColsList without clearing it, so repeated calls
-        /// accumulate entries.
+        /// Each successful call replaces the contents of ColsList.
         /// </summary>
         public bool List()
         {
@@ -293,6 +292,7 @@ namespace WELVAVEX.Seguridad
         }
         private void Record_Load_List()
         {
+            ColsList.Clear();
             foreach (DataRow dr in _Data.Tables[0].Rows)
             {
                 TRegSegMenuxUsuario row = new TRegSegMenuxUsuario();
