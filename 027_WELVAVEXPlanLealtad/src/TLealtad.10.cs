@@ -22,13 +22,13 @@ namespace WELVAVEX.PlanLealtad {
                 vDF_Id = EncriptarAES(pDF_Id, Valor_Llave_AES);
             try {
                 // The body is built by hand; every value, including numbers and the bool, is sent
-                // as a JSON string, and values containing quotes or backslashes are not escaped.
+                // as a JSON string, and the token, terminal and user are escaped as JSON strings.
                 // pNombre is always sent empty.
-                var vParametros = '{' + "\"pConexion\":\"" + pToken + "\",\"pEmp_Id\":\"" + pEmp_Id +
+                var vParametros = '{' + "\"pConexion\":" + JsonConvert.ToString(pToken ?? "") + ",\"pEmp_Id\":\"" + pEmp_Id +
                                   "\",\"pPlan_Id\":\"" + pPlan_Id + "\",\"pTipo_Tarjeta\":\"" + pTipo_Tarjeta +
                                   "\",\"pTarjeta\":\"" + vTarjeta + "\",\"pFactura\":\"" + pFactura +
-                                  "\",\"pTerminal_Id\":\"" + pTerminal + "\",\"pUsuario\":\"" + pUsuario +
-                                  "\",\"pNombre\":\"" + "\",\"pSaldo\":\"" + pSaldo + "\",\"pSuc_Id\":\"" + pSuc_Id +
+                                  "\",\"pTerminal_Id\":" + JsonConvert.ToString(pTerminal ?? "") + ",\"pUsuario\":" + JsonConvert.ToString(pUsuario ?? "") +
+                                  ",\"pNombre\":\"" + "\",\"pSaldo\":\"" + pSaldo + "\",\"pSuc_Id\":\"" + pSuc_Id +
                                   "\",\"pCaja_Id\":\"" + pCaja_Id + "\",\"pEnviar_Correo\":\"" + pEnviar_Correo +
                                   "\",\"pDF_Id\":\"" + vDF_Id + "\"}";
                 var vWebRequest = WebRequest.Create(pUrl_Lealtad);
