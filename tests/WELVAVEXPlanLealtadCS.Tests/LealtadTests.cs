@@ -85,6 +85,20 @@ namespace WELVAVEX.PlanLealtad.Tests
         }
 
         [Fact]
+        public void UnaTerminalYUnUsuarioConBarraInvertida_ActivanYAcumulan()
+        {
+            // Windows names such as CAJA\1 or DOMINIO\cajero reach the service as JSON text.
+            string vTarjeta = Tarjeta_Nueva();
+            TarjetaActivaModel vActiva = _Lealtad.Activar_Tarjeta(_Api.Url + "/Api/Tarjeta/Activar_Tarjeta", "llave", 27, 1, 1, 0, "CAJA\\1", "DOMINIO\\cajero", 7, 1, vTarjeta, false, "", 10);
+            Assert.Equal("", vActiva.Msg_Error);
+
+            MonederoAcumulaModel vSuma = _Lealtad.Monedero_Acumular(_Api.Url + "/Api/Tarjeta/Monedero_Acumula", "llave", 27, "SUMA", 7, 1, vTarjeta, "",
+                "27|1|1|1|100|5|1|9|PV", "100|2|100|0|0|1|60", "1|200|0", "CAJA\\1", 200m, 5, 0, true, false, "", false);
+            Assert.Equal("", vSuma.Mensaje_Error);
+            Assert.Equal(20, vSuma.Saldo_Final);
+        }
+
+        [Fact]
         public void SinServicio_NoLanzaYDevuelveElError()
         {
             string vCerrado = "http://127.0.0.1:" + ApiLealtad.PuertoLibre();
