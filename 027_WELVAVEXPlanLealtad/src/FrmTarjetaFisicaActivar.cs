@@ -107,7 +107,7 @@ namespace WELVAVEX.PlanLealtad
                 // Every value, including the numeric ids, goes out as a JSON string. pPlan_Id is
                 // the Id of the selected PlanesList item, through ValueMember.
                 string PoststringData = "{\"pConexion\":\"" + _Token + "\",\"pEmp_Id\":\"" + _Emp_Id + "\",\"pPlan_Id\":\"" + cmbPlanes.SelectedValue + "\",\"pTipo_Tarjeta\":\"" + _Tipo_Tarjeta + "\",\"pTarjeta\":\"" + tarjeta_encriptada +
-                    "\",\"pFactura\":\"0\",\"pTerminal_Id\":\"" + _Terminal + "\",\"pUsuario\":\"" + _Usuario + "\",\"pNombre\":\"" + "\",\"pSaldo\":\"0\",\"pSuc_Id\":\"" + _Suc_Id + "\",\"pCaja_Id\":\"" + _Caja_Id + 
+                    "\",\"pFactura\":\"0\",\"pTerminal_Id\":" + JsonConvert.ToString(_Terminal ?? "") + ",\"pUsuario\":" + JsonConvert.ToString(_Usuario ?? "") + ",\"pNombre\":\"" + "\",\"pSaldo\":\"0\",\"pSuc_Id\":\"" + _Suc_Id + "\",\"pCaja_Id\":\"" + _Caja_Id + 
                     "\",\"pEnviar_Correo\":\"false\",\"pDF_Id\":\"" + "\"}";
 
                 WebRequest request = WebRequest.Create(_Url_Lealtad_Tarjeta);
