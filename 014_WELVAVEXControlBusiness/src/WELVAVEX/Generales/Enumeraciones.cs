@@ -1,7 +1,7 @@
 namespace WELVAVEX.Generales
 {
     /// <summary>
-    /// The enumerations TRH.8.cs imports with `using static`; none of its lines names a member yet.
+    /// The enumerations TRH.Tipos.cs imports with `using static`; none of its lines names a member yet.
     /// </summary>
     public static class Enumeraciones
     {
