@@ -43,7 +43,7 @@ CREATE TABLE Seg_Codigo_Doble_Factor (
     Documento_Id varchar(50) NULL
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- PL_Consecutivos: the counters of PL_Consecutivo (Nombre '', per Empresa, 0 when the caller passes none)
 -- and PL_ConsecutivoWeb (per Empresa and name); Valor is the last number given.
 CREATE TABLE PL_Consecutivos (

@@ -320,7 +320,7 @@ ALTER TABLE Vendedor ADD Vendedor_Nombre_Completo varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Activo bit NULL
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- Contador_Cadena: the counters of CU_Contador_Cadena_Control, per company, chain and name
 -- (CLIENTE, PROVEEDOR, VENDEDOR); Valor is the last number given.
 CREATE TABLE Contador_Cadena (

@@ -160,7 +160,7 @@ CREATE TABLE Articulo_Prov_Agencia_Descuento (
     Detalle_Fec_Actualizacion datetime NULL
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- EsquemaEmail: the mail templates, one row per section and position of a mail type (TSugerido.EnviarEmail,
 -- 025 TOrdenLocal/TOrdenExterior, 020 TEnvioCorreo.Genera_HTML, 027 TGeneral through ufn_EsquemaEmail).
 CREATE TABLE EsquemaEmail (

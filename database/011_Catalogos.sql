@@ -466,7 +466,7 @@ ALTER TABLE Vendedor ADD Vendedor_Apellido1 varchar(255) NULL
 GO
 ALTER TABLE Vendedor ADD Vendedor_Apellido2 varchar(255) NULL
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- Contador_Empresa: the counters of CU_Contador_Control, per company and name (VARIACION); Valor is the last
 -- number given.
 CREATE TABLE Contador_Empresa (

@@ -448,7 +448,7 @@ CREATE TABLE Monedas (
     Codigo varchar(255) NULL
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- The next number of a chain's counter in cxc_Contadores (Empresa holds the chain), whose Value is the next
 -- number to give, as TCXCCliente.Obtener_Siguiente_Id / Actualizar_Siguiente_Id keep it.
 CREATE PROCEDURE dbo.CXC_SigContador_LDCOM @Cadena_Id int, @Nombre varchar(255) AS

@@ -256,7 +256,7 @@ CREATE TABLE Exp_Orden_Encabezado (
     PRIMARY KEY (Emp_Id, CC_Id, Orden_Id)
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- Exp_Contador_CallCenter: the counters of Exp_Contador_CallCenter_Control, per company, call centre and name
 -- (ORDEN); Valor is the last number given.
 CREATE TABLE Exp_Contador_CallCenter (

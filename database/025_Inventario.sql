@@ -66,7 +66,7 @@ CREATE TABLE Inv_Cola_Comprometido (
     Documento_Id bigint NULL
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- A comma list of article codes as rows (TMovimiento.ValidaExcelMasivo).
 CREATE FUNCTION dbo.FN_Tabla(@Lista varchar(max)) RETURNS TABLE AS RETURN (
     SELECT CAST(value AS varchar(50)) AS Id FROM STRING_SPLIT(@Lista, ',') WHERE value <> ''

@@ -165,7 +165,7 @@ ALTER TABLE PL_Empleados ADD Antiguedad_Reconocida int NULL
 GO
 ALTER TABLE PL_Empleados ADD ReportaAJefe int NULL
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 CREATE PROCEDURE dbo.PL_ConsecutivoWeb @Empresa int, @Nombre varchar(50) AS
 BEGIN
     SET NOCOUNT ON;

@@ -10,7 +10,7 @@ CREATE TABLE Monedero_Tarjeta_X_Laboratorio (
     PRIMARY KEY (Emp_Id, MonederoTarj_Id, Laboratorio_Id)
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- The template rows of a mail type (TGeneral.HTML_Correo_*).
 CREATE FUNCTION dbo.ufn_EsquemaEmail(@Email_Tipo int) RETURNS TABLE AS RETURN (
     SELECT Email_Seccion, Email_Posicion, CAST(Email_Html AS varchar(max)) AS Email_Html,

@@ -547,7 +547,7 @@ CREATE TABLE Estadistica_Vta_Dia_Sucursal (
     PRIMARY KEY (Emp_Id, Suc_Id, Fecha_Id)
 )
 GO
--- Counters and functions (issue 33)
+-- Counters and functions
 -- The "Suc,Bod|Suc,Bod|" list of warehouses a report takes, as rows.
 CREATE FUNCTION dbo.FN_Tabla_Bodega(@Lista varchar(max)) RETURNS TABLE AS RETURN (
     SELECT CAST(LEFT(value, CHARINDEX(',', value) - 1) AS int) AS Suc_Id,

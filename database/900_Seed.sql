@@ -294,13 +294,13 @@ GO
 INSERT INTO Seg_Horario_x_Usuario (Horario_Id, Usuario_Id, HxU_Fec_Actualizacion) VALUES (1, 1, '2024-01-01')
 GO
 
--- ===== 015 synchronisation services (issue 24) =====
+-- ===== 015 synchronisation services =====
 -- The table a register downloads from the server (WCFSincServertoLocal): the currencies of its
 -- company, the changes since its last sync.
 INSERT INTO PV_Sincroniza_Tablas (Tabla_Nombre, Tabla_Orden, Tabla_Filtros, Tabla_Maximo, Tabla_Nombre_Consecutivo, Tabla_Prioridad)
 VALUES ('Moneda', 1, 'Emp_Id,Moneda_Fec_Actualizacion', 0, '', 'A')
 GO
--- ===== 015 Catalogo services, more jobs (issue 21, CatalogoMasTests) =====
+-- ===== 015 Catalogo services, more jobs (CatalogoMasTests) =====
 -- PV_Servicio is created by 021_FacturacionElectronica.sql, which runs after 015_Catalogo.sql:
 -- the columns TServicio writes and reads are added here.
 ALTER TABLE PV_Servicio ADD Servicio_Donacion bit NULL
