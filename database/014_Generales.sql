@@ -1,5 +1,5 @@
 -- Part 014 (ControlBusiness): the tables of the jobs of TGenerales, TLogging, TBancos and
--- TPlanilla (49, NORTEDOR, Manager) that no other script creates. GE_Modulos and
+-- TPlanilla (TipoSeguro, NORTEDOR, ControlEntradasDetalle pieces) that no other script creates. GE_Modulos and
 -- Bitacora_Servicios are names of ours: the code names no table for them (README).
 CREATE TABLE GE_Modulos (
     ID int NOT NULL PRIMARY KEY,
