@@ -330,6 +330,7 @@ Public Class TSincroniza
                 Else
                     METODOS.Save_Msg(Me, .MSG_Error, "Insert")
                     _MsgError = .MSG_Error
+                    _Transaccion.RollBack()
                     Return False
                 End If
             End With
@@ -409,6 +410,7 @@ Public Class TSincroniza
                 .SetValue("Detalle_Procesado", New TValue(True))
                 .SetValue("Sinc_Detalle_Fec_Actualizacion", New TValue(Now))
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Sinc_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
                 .Where(New TField("Sinc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sinc_Id))
                 .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 If Not .Execute Then
@@ -439,6 +441,7 @@ Public Class TSincroniza
                 .SetValue("Sinc_Estado", New TValue("Proc"))
                 .SetValue("Sinc_Fec_Actualizacion", New TValue(Now))
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Sinc_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
                 .Where(New TField("Sinc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sinc_Id))
                 If Not .Execute Then
                     Return False
@@ -788,6 +791,11 @@ Public Class TSincroniza
                                     Throw New Exception(wErr)
                                 End If
                             End If
+                        Else
+                            METODOS.Save_Msg(Me, wQuery.MSG_Error, "Query " & wDtTabla.TableName)
+                            _MsgError += wDtTabla.TableName & "  - " & wQuery.MSG_Error
+                            wErr = _MsgError
+                            Throw New Exception(wErr)
                         End If
                         wNoUpd += 1
                     Next
