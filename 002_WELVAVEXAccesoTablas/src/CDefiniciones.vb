@@ -134,7 +134,7 @@ Public Enum TParam
     TipoCliente
     TipoClienteyNombre
     IdyNombre
-    IdyCadena
+    IdyCadena = 59
     NombreExacto = 39
     CodigoExacto
     ''' <summary>A date-range filter (FechaDesde to FechaHasta).</summary>
