@@ -566,12 +566,14 @@ Public Class TRegFacturaLinea
         _Precio(3) = 0.0
         _Precio(4) = 0.0
         _Precio(5) = 0.0
+        Array.Clear(_Precio, 0, _Precio.Length)
         _Margen(0) = 0.0
         _Margen(1) = 0.0
         _Margen(2) = 0.0
         _Margen(3) = 0.0
         _Margen(4) = 0.0
         _Margen(5) = 0.0
+        Array.Clear(_Margen, 0, _Margen.Length)
         _Puntaje = 0
         ' Descuento, Promocion, PromPatrocinador, Descuento_Laboratorio and Alerta reset to
         ' Nothing. Only Datos, Alertas and Datos_Lealtad get new objects.
