@@ -295,6 +295,7 @@ Public Class TRegArticuloSugerido
     End Property
     Public Sub Initialize()
         _Emp_Id = 0
+        _Suc_Id = 0
         _Articulo_Id = ""
         _Sustituto_Id = ""
         _Articulo_Nombre = ""
