@@ -132,6 +132,7 @@ Public Class TRegArticuloLote
         _Lote_Fecha_Vencimiento = "1900/01/01"
         ' A reset lot always starts with Lote_Estado set to False.
         _Lote_Estado = False
+        _Lote_Usuario_Modifica = 0
         _Fec_Actualizacion = "1900/01/01"
         _Lote_Fecha_Ingreso = "1900/01/01"
         _Lote_Usuario_Nombre = ""
