@@ -15,7 +15,7 @@ Public Class TRegArticuloXBodegaXLote
 
     Private _Lote_Numero As String
 
-    Private _Existencia As Integer
+    Private _Existencia As Double
 
     Private _Fecha_Vencimiento As Date
 
