@@ -631,6 +631,7 @@ Public Class TRegArticuloXSucursal
         _Emp_Id = 0
         _Suc_Id = 0
         _Articulo_Id = ""
+        _Articulo_Nombre = ""
         _Suc_Nombre = ""
         _Articulo_Codigo_Principal = ""
         _tipo = ""
@@ -1026,6 +1027,7 @@ Public Class TRegAXBXS
         _Suc_Id = 0
         _Suc_Nombre = ""
         _Bodega_Id = 0
+        _Bodega_Nombre = ""
         _Articulo_Id = ""
         _Codigo_Principal = ""
         _Articulo_Nombre = ""
