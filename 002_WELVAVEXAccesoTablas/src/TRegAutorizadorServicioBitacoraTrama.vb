@@ -36,7 +36,7 @@ Public Class TRegAutorizadorServicioBitacoraTrama
 
     Private _Bitacora_Referencia As String
 
-    Private _Bitacora_Usuario As Integer
+    Private _Bitacora_Usuario As String
 
     Private _Bitacora_Fecha As Date
 
@@ -202,7 +202,7 @@ Public Class TRegAutorizadorServicioBitacoraTrama
 
         _Bitacora_Referencia = String.Empty
 
-        _Bitacora_Usuario = 0
+        _Bitacora_Usuario = String.Empty
 
         ' The date comes from the clock at the moment of the reset, not from the time the message
         ' was sent or received.
