@@ -265,6 +265,9 @@ Public Class TRegBoletaLocal
         _Usuario_Calculo = 0
         _Monto_Bonificacion = 0
         _Prov_distribuye = False
+        _Conteo_Tipo = 0
+        _Conteo_Documento = 0
+        _Pedido_Id = 0
     End Sub
 
 End Class
