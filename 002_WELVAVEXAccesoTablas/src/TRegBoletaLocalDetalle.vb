@@ -536,6 +536,7 @@ Public Class TRegBoletaLocalDetalle
         _SubTotal_Neto = 0
 
         _Gasto = 0
+        _Gasto_Externo = 0
         _Total = 0
 
         _Costo_Promedio_Inv = 0
@@ -553,6 +554,9 @@ Public Class TRegBoletaLocalDetalle
         _Bonifica_AfectaCosto = False
         _Impuesto_Bonifica = 0
         _Articulo_Aplica_Lote = False
+        _Articulo_Vence = False
+        _Articulo_Dias_Vence = 0
+        _Articulo_Codigo_Principal = ""
 
 
     End Sub
