@@ -426,6 +426,7 @@ Public Class TRegCaja
 		_Factura = 0
 		_Devolucion = 0
 		_Cliente_Id = 0
+		_Cliente_Nombre = ""
 		_Tipo_Id = 0
 		_SubDoc_Id = 0
 		_SubDoc_Nombre = ""
