@@ -67,6 +67,7 @@ Public Class TRegCajaCierre
         _Ret_Otra = 0
         _Devoluciones = 0
         _Devoluciones_Credito = 0
+        _Devoluciones_EFectivo = 0
         _Devoluciones_Adicionales = 0
         ' Articulos is reset to Nothing, not to an empty DataSet. Its tables cannot be read after
         ' a reset until a DataSet is assigned.
