@@ -173,6 +173,7 @@ Public Class TRegCajaLector
         Me._Emp_Id = 0
         Me._Suc_Id = 0
         Me._Caja_Id = 0
+        Me._Puerto = ""
         Me._BitsXSegundo = 0
         Me._ParadaBit = 0
         Me._Paridad = ""
