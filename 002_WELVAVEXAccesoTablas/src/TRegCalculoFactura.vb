@@ -189,6 +189,7 @@ Public Class TRegCalculoFactura
         _Emp_id = CInt(0)
         _Suc_id = CInt(0)
         _Calculo_id = CLng(0)
+        _Detalle_id = CInt(0)
         _Factura_id = CStr("")
         _Moneda_id = CInt(0)
         _Prov_id = CInt(0)
