@@ -190,6 +190,7 @@ Public Class TRegCalculoFactura_Locales
         Me._Bodega_id = 0
         Me._Boleta_id = 0
         Me._Factura_id = ""
+        Me._Detalle_id = 0
         Me._Moneda_id = 0
         Me._Prov_id = 0
         Me._tipo_id = 0
