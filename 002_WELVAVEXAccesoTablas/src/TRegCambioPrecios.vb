@@ -173,6 +173,7 @@ Public Class TRegCambioPrecios
         Emp_id = 0
         Suc_id = 0
         Precios_id = 0
+        Articulo_Id = ""
         Descripcion = ""
         Usuario_Aplica = 0
         Fecha_Aplica = CDate("1900/01/01")
