@@ -120,6 +120,7 @@ Public Class TRegCediInterfazColaEnvio
         _Cola_Id = 0
         _Emp_Id = 0
         _Suc_Id = 0
+        _CEDI_Id = 0
         _Bodega_Id = 0
         _Documento_Tipo = ""
         _Documento_Id = 0
