@@ -15,7 +15,7 @@ Public Class TRegColaEnvioCorreo
     Private _Suc_Nombre As String
     Private _Caja_Id As Integer
     Private _Caja_Nombre As String
-    Private _Factura_Id As Integer
+    Private _Factura_Id As Long
     Private _Cola_Monto As Double
     Private _Cola_Detalle As String
     Private _Cola_Fecha As Date
