@@ -340,6 +340,7 @@ Public Class TRegColaInventario
         _Emp_id = Nothing
         _Suc_id = Nothing
         _Bodega_id = Nothing
+        _Caja_id = Nothing
         ' Articulo_id, _Tipo and _Lote_Numero reset to "", so they are not Nothing right after
         ' Initialize.
         _Articulo_id = ""
