@@ -107,6 +107,7 @@ Public Class TRegColaComprometido
         ' carries 1900-01-01, not the Date default of 0001-01-01.
         _Fecha = "1900/01/01"
         _Cantidad = 0
+        _Documento_Tipo = ""
         _Documento_Id = 0
     End Sub
 End Class
@@ -965,6 +966,7 @@ Public Class TRegCalculoPreciosLocal
 
 
         _Precio_Ext_Prop1 = 0
+        _Precio_Ext_Prop2 = 0
         _Precio_Ext_Prop3 = 0
         _Precio_Ext_Prop4 = 0
         _Precio_Ext_Prop5 = 0
@@ -1215,6 +1217,7 @@ Public Class TRegColaExistenciasLote
         _Bodega_id = 0
         _Caja_id = 0
         _Prov_id = 0
+        _Lote_Numero = ""
         _Articulo_id = ""
         ' Same 1900-01-01 reset date as the other queue records, assigned from a string.
         _Fecha = "1900/01/01"
@@ -1226,7 +1229,7 @@ Public Class TRegColaExistenciasLote
         _Cliente_Id = 0
         _Agencia_id = 0
         _Afiliado_id = 0
-        _Documento_Tipo = 0
+        _Documento_Tipo = ""
         _Documento_Id = 0
         _TipoDocumento_Id = 0
         _Suc_Id_Relacion = 0
@@ -1336,6 +1339,7 @@ Public Class TRegColaTransito
         _Articulo_id = ""
         _Fecha = "1900/01/01"
         _Cantidad = 0
+        _Documento_Tipo = ""
         _Tipo = ""
         _Documento_Id = 0
         ' This later assignment overwrites the "" set a few lines above, so a reset record always
