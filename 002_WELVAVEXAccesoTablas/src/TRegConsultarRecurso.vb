@@ -234,6 +234,7 @@ Namespace WELVAVEX.AccesoTablas
             _Version_Minor = 0
             _Version_Revision = 0
             _Ultima_Actualizacion = ""
+            _Requiere_Aprobacion = False
 
         End Sub
 
