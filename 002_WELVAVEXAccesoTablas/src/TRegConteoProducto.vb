@@ -161,7 +161,10 @@ Public Class TRegConteoProducto
         _Estado = ""
         _Fecha_Aplica = CDate("1900/01/01")
         _Usuario_Aplica = Nothing
+        _Mov_Id_Entrada = Nothing
+        _Mov_Id_Salida = Nothing
         _Detalle = Nothing
+        _Tipo_TF = Nothing
     End Sub
 End Class
 End Namespace
