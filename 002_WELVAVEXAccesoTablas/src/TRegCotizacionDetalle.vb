@@ -110,6 +110,7 @@ Public Class TRegCotizacionDetalle
         Me._Detalle_Id = 0
         Me._Cotizacion_cantidad = 0
         Me._Articulo_id = ""
+        Me._Nombre = ""
         ' Assigning Nothing to a Double gives its default, so the price becomes 0, the same as the
         ' quantity above.
         Me._Cotizacion_Precio = Nothing
