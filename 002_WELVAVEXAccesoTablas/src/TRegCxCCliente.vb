@@ -155,6 +155,8 @@ Public Class TRegCxCCliente
         _Fax = ""
         _Cobrador = 0
         _Plazo = 0
+        _Limite_Credito = 0
+        _Saldo_Acreedor = 0
         _Porc_Dsc = 0
         _Dias_Pronto_Pago = 0
         _Cuenta_Mora = 0
