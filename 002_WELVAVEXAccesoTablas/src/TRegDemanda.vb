@@ -83,6 +83,7 @@ Public Class TRegDemanda
         ' Built with the Date constructor, so no culture-dependent parsing happens. The result is
         ' the same 1 Jan 1900 that the other records get from a String.
         Me._Fecha = New Date(1900, 1, 1)
+        Me._Usuario = ""
 
     End Sub
 
