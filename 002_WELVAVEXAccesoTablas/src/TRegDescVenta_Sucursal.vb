@@ -50,6 +50,7 @@ Public Class TRegDescVenta_Sucursal
         _Emp_ID = Nothing
         _Descuento_ID = Nothing
         _Suc_ID = Nothing
+        _Activo = Nothing
     End Sub
 End Class
 End Namespace
