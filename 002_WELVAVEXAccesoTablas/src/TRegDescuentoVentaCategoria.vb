@@ -136,6 +136,7 @@ Public Class TRegDescuentoVentaCategoria
         _SubCategoria3_Id = 0
         _SubCategoria4_Id = 0
         _Porcentaje_Contado = 0
+        _Porcentaje_Credito = 0
 
         _Consecutivo = 0
         ' Converted from text on assignment. A reset row carries 1900-01-01, not
