@@ -540,6 +540,8 @@ Namespace WELVAVEX.AccesoTablas
             _Impreso = False
             _Impreso_Fecha = "1990/01/01"
             _Transporte = False
+            _Usuario_Despacha = 0
+            _Estado_Despacho = ""
             _Detalle = Nothing
             _Datos_Picking_Impresor = Nothing
             _Usuario_Conteo = 0
