@@ -361,6 +361,10 @@ Namespace WELVAVEX.AccesoTablas
             _Estado = ""
             _Articulo_Decimales = False
             _Cantidad_Picking = 0
+            _Aplica_Lote = False
+            _Articulo_Codigo_Principal = ""
+            _Articulo_Vence = False
+            _Articulo_Dias_Vence = 0
         End Sub
 
 
