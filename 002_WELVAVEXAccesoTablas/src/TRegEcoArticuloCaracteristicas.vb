@@ -72,7 +72,7 @@ Public Class TRegEcoArticuloCaracteristicas
     Public Sub Initialize()
         Me._Emp_Id = 0
         Me._Caract_Id = 0
-        Me._Articulo_Id = 0
+        Me._Articulo_Id = ""
         Me._Nombre = ""
         Me._Descripcion = ""
         Me._Orden = 0
