@@ -59,7 +59,7 @@ Public Class TRegEcoCalificacionArticuloOrden
         Me._Orden = 0
         Me._Articulo = ""
         Me._Puntuacion = 0
-        Me._Comentario = 0
+        Me._Comentario = ""
         Me._Fecha = "1900/01/01"
     End Sub
 End Class
