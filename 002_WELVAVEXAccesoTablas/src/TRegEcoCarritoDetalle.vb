@@ -103,7 +103,7 @@ Public Class TRegEcoCarritoDetalle
     Public Sub Initialize()
         Me._Detallae_Id = 0
         Me._Carrito_Id = 0
-        Me._Articulo_Id = 0
+        Me._Articulo_Id = ""
         Me._Articulo_Nombre = ""
         Me._Cantidad = 0
         Me._Precio = 0.0
