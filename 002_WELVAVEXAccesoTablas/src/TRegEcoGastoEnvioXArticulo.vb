@@ -99,7 +99,7 @@ Public Class TRegEcoGastoEnvioXArticulo
 		_Gasto_Id = 0
 		_Usuario_Id = 0
 		_Articulo_Nombre = ""
-        _Articulo_Id = 0
+        _Articulo_Id = ""
 		_GEXA_Monto = 0
 		_Nombre_Gasto = ""
         _Cantidad = 0
