@@ -421,6 +421,7 @@ Public Class TRegEcoOrden
         _SubTotal = 0
         _GastosEnvio = 0
         _Total = 0
+        _Forma_Pago_Id = 0
         _Estado = ""
         _FechaCreacion = "01/01/1900"
         _Articulo_Id = ""
@@ -429,6 +430,7 @@ Public Class TRegEcoOrden
         _Articulo_Activo = True
         _Precio = 0
         _Cantidad = 0
+        _Cantidad_Despacho = 0
         _Venta_Id = 0
         _NumTarjeta = ""
         _TipoTarjeta = ""
