@@ -76,7 +76,7 @@ Public Class TRegEcoPregFrecuentes
     ''' </summary>
     Public Sub Initialize()
         _Emp_Id = 0
-        _Articulo_Id = 0
+        _Articulo_Id = ""
         _PregFrec_Id = 0
         _PregFrec_Descripcion = ""
         _PregFrec_Orden = 0
