@@ -335,8 +335,8 @@ Public Class TRegEcoVentaEncabezado
     End Property
 
     ''' <summary>
-    ''' Resets the ids and Gasto_Monto to 0, the address and invoice strings to empty, and
-    ''' Factura_Formato_Extranjero to False.
+    ''' Resets the ids and Gasto_Monto to 0, the address, delivery type and invoice strings to empty, and
+    ''' Factura_Formato_Extranjero and Venta_Tarjeta_Valida to False.
     ''' </summary>
     Public Sub Initialize()
         _Emp_id = 0
@@ -362,6 +362,9 @@ Public Class TRegEcoVentaEncabezado
         _Gasto_Monto = 0
         _CallCenter = 0
         _Orden_Id = 0
+        _Orden_Tipo_Entrega = ""
+        _Suc_Id_PUP = 0
+        _Venta_Tarjeta_Valida = False
         _Identificacion_Id = ""
         _Factura_Formato_Extranjero = False
         _Factura_Nombre = ""
