@@ -126,19 +126,20 @@ Public Class TRegEcoVentaPago
     End Property
 
     ''' <summary>
-    ''' Zeroes Id, Venta_Id, TipoTarjeta and Monto, and empties Hash.
+    ''' Zeroes Id, Venta_Id, TipoTarjeta, Monto and Forma_Pago_Id, and empties the references and Hash.
     ''' </summary>
     Public Sub Initialize()
         _Id = 0
         _Venta_Id = 0
         _Tipo_Id = 0
         _Monto = 0
-        _Referencia1 = 0
-        _Referencia2 = 0
-        _Referencia3 = 0
-        _Referencia4 = 0
-        _Referencia5 = 0
+        _Referencia1 = ""
+        _Referencia2 = ""
+        _Referencia3 = ""
+        _Referencia4 = ""
+        _Referencia5 = ""
         _Hash = ""
+        _Forma_Pago_Id = 0
     End Sub
 
 End Class
