@@ -96,6 +96,7 @@ Public Class TRegEspecificacion
         Me._Espec_Id = 0
         Me._Nombre = ""
         Me._Tipo = ""
+        Me._Tipo_Busqueda = ""
         Me._Orden = 0
         Me._Fec_Actualizacion = "1900/01/01"
 
