@@ -59,6 +59,7 @@ Public Class TRegEspecificacionCustom
 
         Me._Emp_Id = 0
         Me._Espec_Id = 0
+        Me._Especif_Custom_Id = 0
         Me._Especif_Custom_Nombre = ""
         ' The string converts implicitly to 1 January 1900, which stands for "no update date yet".
         Me._Fec_Actualizacion = "1900/01/01"
