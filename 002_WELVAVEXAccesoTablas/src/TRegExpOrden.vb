@@ -216,10 +216,14 @@ Public Class TRegExpOrden
         ' reads them after a reset must create them or check for Nothing first.
         _DetalleOrden = Nothing
         _Ubicacion = Nothing
+        _Pago_Tipo_Id = 0
         _Pago_Tarjeta_Id = 0
         _Pago_NumTarjeta = ""
         _Observacion = ""
         _Eco_Venta_Id = 0
+        _Orden_Suc_Factura = 0
+        _Orden_Tipo_Entrega = ""
+        _Venta_Tarjeta_Valida = False
         _Identificacion_Id = ""
         ' This is the only non-zero default in the record. SubDocumento_Id is 1 after a reset but
         ' 0 in a new instance that was never initialized.
