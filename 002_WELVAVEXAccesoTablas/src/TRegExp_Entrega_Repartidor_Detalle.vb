@@ -272,7 +272,7 @@ Public Class TRegExp_Entrega_Repartidor_Detalle
         _Entrega_Consecutivo = 0
         _Entrega_Consecutivo_Detalle = 0
         _Entrega_Cubicaje_Total = 0
-        _Entrega_Direccion = 0
+        _Entrega_Direccion = ""
         _Entrega_Estatus = ""
         ' The string becomes a Date at run time, which compiles only with Option Strict Off.
         ' 1900-01-01 lies inside the SQL Server datetime range, which starts in 1753;
