@@ -1318,24 +1318,22 @@ Public Class TRegExp_Orden_Encabezado_Par
         _EstatusNombre = ""
         _Suc_NombreFact = ""
         _Repartidor_Nombre = ""
-        ' Each timer gets the current local date and time as an OLE Automation number, read as
-        ' seconds. For example, an OA value of 45000.5 gives 45000.5 seconds, about 12 h 30 min
-        ' 0.5 s. Now is read once per line, so the fourteen spans can differ by the time the
-        ' method takes to run.
-        _Tiempo_Orden = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Maximo_Orden = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Cambio_Orden = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Despacho = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Maximo_Despacho = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Cambio_Despacho = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Factura = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Maximo_Factura = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Cambio_Factura = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Ruta = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Maximo_Ruta = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Cambio_Ruta = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Retraso = TimeSpan.FromSeconds(Now.ToOADate)
-        _Tiempo_Estimado = TimeSpan.FromSeconds(Now.ToOADate)
+        ' Each timer gets the current local time of day. Now is read once per line, so the
+        ' fourteen spans can differ by the time the method takes to run.
+        _Tiempo_Orden = Now.TimeOfDay
+        _Tiempo_Maximo_Orden = Now.TimeOfDay
+        _Tiempo_Cambio_Orden = Now.TimeOfDay
+        _Tiempo_Despacho = Now.TimeOfDay
+        _Tiempo_Maximo_Despacho = Now.TimeOfDay
+        _Tiempo_Cambio_Despacho = Now.TimeOfDay
+        _Tiempo_Factura = Now.TimeOfDay
+        _Tiempo_Maximo_Factura = Now.TimeOfDay
+        _Tiempo_Cambio_Factura = Now.TimeOfDay
+        _Tiempo_Ruta = Now.TimeOfDay
+        _Tiempo_Maximo_Ruta = Now.TimeOfDay
+        _Tiempo_Cambio_Ruta = Now.TimeOfDay
+        _Tiempo_Retraso = Now.TimeOfDay
+        _Tiempo_Estimado = Now.TimeOfDay
         ' Tipo_Trancurrido resets to 0, unlike the TimeSpan fields above it, which reset from the
         ' clock.
         _Tipo_Trancurrido = 0
