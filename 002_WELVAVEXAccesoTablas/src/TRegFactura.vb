@@ -503,8 +503,8 @@ Public Class TRegFactura
         End Set
     End Property
     ''' <summary>
-    ''' Initialize never assigns this field. A reset instance still holds the table from the
-    ''' previous invoice here, while Detalle and Servicios go back to Nothing.
+    ''' Same reference handling as Servicios. Initialize sets it to Nothing, together with Detalle
+    ''' and Servicios, so check before reading rows.
     ''' </summary>
     Public Property Pendiente_Entrega() As DataTable
         Get
@@ -1250,6 +1250,7 @@ Public Class TRegFactura
         ' still holding the old reference keeps its rows.
         _Detalle = Nothing
         _Servicios = Nothing
+        _Pendiente_Entrega = Nothing
         _PreFactura_id = 0
         _PreFactura_Fecha = #1/1/1900#
         _Transporte = False
