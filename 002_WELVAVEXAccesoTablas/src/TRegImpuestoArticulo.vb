@@ -73,9 +73,11 @@ Public Class TRegImpuestoArticulo
     ''' Articulo_Id becomes an empty string rather than Nothing.
     ''' </summary>
     Public Sub Initialize()
+        _Consecutivo = 0
         _Emp_Id = 0
         _Articulo_Id = ""
         _Impuesto_Id = 0
+        _Impuesto_Nombre = ""
         _Monto = 0
     End Sub
 End Class
