@@ -15,7 +15,7 @@ Public Class TRegKioscoImagen
         End Set
     End Property
 
-    Private _Kiosco_Id As String
+    Private _Kiosco_Id As Integer
     Public Property Kiosco_Id As Integer
         Get
             Return _Kiosco_Id
