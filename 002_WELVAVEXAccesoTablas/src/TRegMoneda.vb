@@ -92,6 +92,7 @@ Public Class TRegMoneda
     Public Sub Initialize()
         _Emp_Id = 0
         _Moneda_Id = 0
+        _Moneda_Cambio = 0
         _Nombre = ""
         _Simbolo = ""
         _Local = False
