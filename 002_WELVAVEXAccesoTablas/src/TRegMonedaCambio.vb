@@ -65,6 +65,7 @@ Public Class TRegMonedaCambio
         ' Uses the same 1900/01/01 reset date as TRegIncidencia.
         _Fecha_Id = CDate("1900/01/01")
         _Monto = 0.0
+        _Id = 0.0
     End Sub
 
 End Class
