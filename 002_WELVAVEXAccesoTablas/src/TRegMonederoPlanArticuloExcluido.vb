@@ -59,7 +59,7 @@ Public Class TRegMonederoPlanArticuloExcluido
     Public Sub Initialize()
         _Emp_Id = 0
         _Monedero_Id = 0
-        _Articulo_Id = 0
+        _Articulo_Id = ""
         ' Reset date 1900/01/01, converted from the string at run time.
         _Fec_Actualizacion = "1900/01/01"
         _Consecutivo = 0
