@@ -177,7 +177,7 @@ Public Class TRegNauca_x_Pais
 
         _Emp_Id = 0
         _Nauca_Id = ""
-        _Pais_Id = 0
+        _Pais_Id = ""
         _DAI = 0
         _Selectivo = 0
         _Ley6946 = 0
