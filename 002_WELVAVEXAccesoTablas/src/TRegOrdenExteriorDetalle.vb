@@ -12,10 +12,9 @@ Public Class TRegOrdenExteriorDetalle
     Dim _Articulo_Id As String
     Dim _Articulo_Nombre As String
     ''' <summary>
-    ''' Stored as Integer although the Nauca_Id property is String, so every read and write goes
-    ''' through a number conversion.
+    ''' Stored as String like the Nauca_Id property, so the code is kept exactly as given.
     ''' </summary>
-    Dim _Nauca_Id As Integer
+    Dim _Nauca_Id As String
     Dim _Transito As Boolean
     Dim _Fecha As Date
     Dim _Bulto As Double
@@ -99,9 +98,8 @@ Public Class TRegOrdenExteriorDetalle
         End Set
     End Property
     ''' <summary>
-    ''' Setting a string converts it to the Integer field. "0123" reads back as "123", and text that
-    ''' is not a number throws InvalidCastException on set. After Initialize this returns "0", not
-    ''' an empty string.
+    ''' The string is kept as given, so "0123" reads back as "0123" and separators are preserved.
+    ''' After Initialize this returns "0", not an empty string.
     ''' </summary>
     Public Property Nauca_Id As String
         Get
@@ -355,8 +353,8 @@ Public Class TRegOrdenExteriorDetalle
         _Detalle_Id = 0
         _Articulo_Id = ""
         _Articulo_Nombre = ""
-        ' Integer zero, so the String property reads "0" after a reset.
-        _Nauca_Id = 0
+        ' Text zero, so the String property reads "0" after a reset.
+        _Nauca_Id = "0"
         _Transito = False
         ' The string is converted to a Date on assignment. 1 January 1900 is the "no date" value
         ' after a reset, so checks for an unset date must compare against it, not Date.MinValue.
