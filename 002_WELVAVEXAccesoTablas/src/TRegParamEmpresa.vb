@@ -407,7 +407,7 @@ Namespace WELVAVEX.AccesoTablas
         End Property
         Public Property Tipo_Costeo() As TipoCosteo
             Get
-                Return TipoCosteo.CostoPromedio
+                Return _Tipo_Costeo
             End Get
             Set(ByVal Value As TipoCosteo)
                 _Tipo_Costeo = Value
