@@ -472,6 +472,13 @@ Public Class TRegParametroCallCenter
         _Servicio_Id = 0
         _Flete_Monto = 0.0
         _ParMontoRepartidor = False
+        _ParClase_I = ""
+        _ParClase_M = ""
+        _ParClase_T = ""
+        _ParClase_N = ""
+        _ParClase_E = ""
+        _ParBing_Maps_Key = ""
+        _Fec_Actualizacion = ("1900/01/01")
         _ParRepartidorActivaTracking = False
         ' This is the only non-zero default in the reset. The active service country is 1 after
         ' Initialize but 0 in an instance that was never initialized.
