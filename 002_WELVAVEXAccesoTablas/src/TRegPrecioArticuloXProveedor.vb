@@ -70,12 +70,13 @@ Public Class TRegPrecioArticuloXProveedor
 #End Region
 
     ''' <summary>
-    ''' Resets the ids and PAxP_Orden to 0 and Articulo_Id to "".
+    ''' Resets the ids and PAxP_Orden to 0 and Articulo_Id and Prov_Nombre to "".
     ''' </summary>
     Public Sub Initialize()
         _Emp_Id = 0
         _Articulo_Id = ""
         _Prov_Id = 0
+        _Prov_Nombre = ""
         _PAxP_Orden = 0
     End Sub
 
