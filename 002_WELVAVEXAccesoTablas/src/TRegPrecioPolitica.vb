@@ -205,6 +205,7 @@ Public Class TRegPrecioPolitica
         _Politica_Precio_Destino = ""
         _Politica_sucursales = ""
         _Politica_Usuario = 0
+        _Ult_Calculo = "1900/01/01"
     End Sub
 
 End Class
