@@ -62,6 +62,8 @@ Namespace WELVAVEX.AccesoTablas
             _Emp_Id = 0
             _Precio_Tipo_Formula_Id = 0
             _Precio_Tipo_Formula_Nombre = ""
+            _Precio_Tipo_Formula_PrecioOrigen = False
+            _Precio_Tipo_Formula_PrecioDestino = False
         End Sub
 
     End Class
