@@ -462,7 +462,8 @@ Public Class TRegPrefacProforma
 
     ''' <summary>
     ''' Resets ids and amounts to 0, texts to empty, flags to False and dates to 1 Jan 1900. Only
-    ''' Estado gets a non-empty default.
+    ''' Estado gets a non-empty default. Tipo keeps its value, as it picks the tables that Record_Load
+    ''' reads after the reset.
     ''' </summary>
     Public Sub Initialize()
 
@@ -512,6 +513,8 @@ Public Class TRegPrefacProforma
         Me._Exonera_Nombre = ""
         Me._Exonera_Fecha = #1/1/1900#
         Me._Exonera_Porcentaje = 0
+        Me._Bodega_Id = 0
+        Me._Identificacion_Id = ""
     End Sub
 
 
