@@ -553,6 +553,7 @@ Public Class TRegPrefacturaDetalle
         _Prefactura_Id = 0
         _Detalle_Id = 0
         _Articulo_Id = ""
+        _Articulo_Nombre = ""
         _Cantidad = 0
         _Cantidad_Comprometida = 0
         _Costo_Unitario = 0
