@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports WELVAVEX.AccesoDatos
 
 Namespace WELVAVEX.AccesoTablas
@@ -494,7 +495,9 @@ Public Class TRegPreventa
             Return _Preventa_Exonera_Porcentaje
         End Get
         Set(value As String)
-            _Preventa_Exonera_Porcentaje = value
+            If Not Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, _Preventa_Exonera_Porcentaje) Then
+                Double.TryParse(value, NumberStyles.Float, CultureInfo.CurrentCulture, _Preventa_Exonera_Porcentaje)
+            End If
         End Set
     End Property
 
