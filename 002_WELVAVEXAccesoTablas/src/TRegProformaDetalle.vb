@@ -319,6 +319,7 @@ Public Class TRegProformaDetalle
         _Proforma_Id = 0
         _Detalle_Id = 0
         _Articulo_Id = ""
+        _Articulo_Nombre = ""
         _Cantidad = 0
         _Costo_Unitario = 0
         _Precio_Unitario = 0
