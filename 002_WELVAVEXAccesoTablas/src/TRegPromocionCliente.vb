@@ -73,6 +73,8 @@ Public Class TRegPromocionCliente
         _Emp_Id = 0
         _Promocion_Cupon_Id = 0
         _Cliente_Id = 0
+        _Consecutivo = 0
+        _Cliente_Nombre = ""
         _Fec_Actualizacion = "1900/01/01"
 
     End Sub
