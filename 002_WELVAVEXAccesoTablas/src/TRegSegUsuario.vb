@@ -380,6 +380,12 @@ Public Class TRegSegUsuario
     Public Property Usuario_Fec_Elimina_Huella As String
 
     Public Sub Initialize()
+        _Emp_Id = 0
+        _Vendedor_Id = 0
+        _MuestraPrecio = False
+        _CC_Id = 0
+        _Repartidor_Id = 0
+        _ConexionBDServer = ""
         _Usuario_Id = 0
         _Rol_Id = 0
         _Rol_Nombre = ""
