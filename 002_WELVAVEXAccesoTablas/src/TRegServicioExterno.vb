@@ -395,6 +395,7 @@ Public Class TRegServicioExterno
         _Servicio_Pago_Extranjera = Nothing
         _Servicio_Pago_Cheque = Nothing
         _Servicio_Pie_Pagina = String.Empty
+        _Servicio_Articulo_Id = String.Empty
         _Imagen_Path = String.Empty
         ' For the same reason, "0" reads back as 0.0 through Servicio_Monto.
         _Servicio_Monto = CStr(0)
