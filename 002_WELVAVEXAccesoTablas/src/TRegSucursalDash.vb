@@ -452,6 +452,7 @@ Public Class TRegSucursalDash
         _Suc_Express_Reparto = 0
         _Tipo_Sucursal = 0
         _Activo = 0
+        _Suc_Ecommerce = 0
     End Sub
 
     ''' <summary>
