@@ -297,6 +297,7 @@ Public Class TRegSugeridoEncabezado
         _Usuario_Anula = 0
         _Inc_Pedidos_Esp = False
         _Promedio_Venta = 0
+        _Tipo = 0
         ' Tipo_PVD and Valor_PVD reset to 1 and 30, so a freshly reset header already carries
         ' these settings.
         _Tipo_PVD = 1
