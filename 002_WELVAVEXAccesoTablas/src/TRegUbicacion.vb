@@ -247,6 +247,7 @@ Public Class TRegUbicacion
         _Nivel1_Id = 0
         _Nivel2_Id = 0
         _Nivel3_Id = 0
+        _Nivel4_Id = 0
         _Ubicacion_Localidad = ""
         _Ubicacion_Num_Localidad = ""
         _Ubicacion_Barrio = ""
@@ -263,6 +264,7 @@ Public Class TRegUbicacion
         _Ubicacion_Ultimo_RFC = ""
         _Latitud = 0
         _Longitud = 0
+        _Ubicacion_Telefono = 0
 
     End Sub
 
