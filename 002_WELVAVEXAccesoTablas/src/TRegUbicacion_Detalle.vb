@@ -248,6 +248,7 @@ Public Class TRegUbicacion_Detalle
         Me._Emp_id = 0
         ' Ubicacion_Id is a String, so assigning 0 stores the text "0", not an empty string.
         Me._Ubicacion_Id = 0
+        Me._Detalle_Id = 0
         Me._Ubicacion_Nombre = ""
         ' The four level ids all reset to 0 together.
         Me._Nivel1_Id = 0
@@ -268,6 +269,7 @@ Public Class TRegUbicacion_Detalle
         Me._Ubicacion_Ultima_Orden = "1900-01-01"
         Me._Ubicacion_Ultimo_CI = ""
         Me._Ubicacion_Ultimo_RFC = ""
+        Me._Ubicacion_Ecommerce = False
         Me._Latitud = 0.0
         Me._Longitud = 0.0
     End Sub
