@@ -91,6 +91,7 @@ Public Class TRegVariacion
         _ArticuloId = 0
         _Atributo_Id = 0
         _Atributo_Nombre = ""
+        _Articulo_Nombre = ""
         _Artributo_Detalle_Id = 0
         _Atributo_Detalle_Nombre = ""
 
