@@ -612,10 +612,10 @@ Public Enum TTipoReporte
     Fact_VentasEstadistica_x_Impuestos = 483
 
     ''' <summary>
-    ''' Shares 409 with Inv_Articulos_Con_Transito, so the two are the same value once stored, cast
-    ''' or compared.
+    ''' Holds 410, a number of its own, so it stays distinct from Inv_Articulos_Con_Transito once
+    ''' stored, cast or compared.
     ''' </summary>
-    Notas_Proveedor = 409
+    Notas_Proveedor = 410
 
     Reporte_Regalias_Bodega = 412
     Reporte_Lotes_X_Vencer = 413
