@@ -543,12 +543,14 @@ Public Class TParametrosEmpresa
         _Param.Ticket2_Pie = ""
         _Param.Ticket3_Pie = ""
         _Param.Ticket4_Pie = ""
+        _Param.Ticket5_Pie = ""
         _Param.TicketRegalo_Pie = ""
         _Param.TicketRecibo_Pie = ""
         _Param.Ticket1_Copias = 0
         _Param.Ticket2_Copias = 0
         _Param.Ticket3_Copias = 0
         _Param.Ticket4_Copias = 0
+        _Param.Ticket5_Copias = 0
         _Param.Retiro_Copias = 0
         _Param.Dias_Inicio_PVD = 0
 
@@ -639,8 +641,35 @@ Public Class TParametrosEmpresa
         _Param.Valida_Facturas_Duplicadas_Proveedor = False
         _Param.Aplicar_Recibos_Sin_Asociar_Facturas = False
         _Param.Tipo_Precio_Sucursal = False
+        _Param.Factor_Venta_Requerido = False
+        _Param.MostrarDescuentoProformaPrefac = False
 
-        _Param.Estado_Prefactura_Movil = pg_Estado_Prefactura_Movil
+        _Param.Actualizador_Ruta = ""
+        _Param.Actualizador_UtilizaFTP = False
+        _Param.Actualizador_Usuario = ""
+        _Param.Actualizador_Password = ""
+
+        _Param.Dias_Mostrar_Web_HH_Orden = 0
+        _Param.Dias_Mostrar_Web_HH_Boleta = 0
+        _Param.Validar_Totales_Factura_Proveedor = False
+        _Param.Compra_Dirigida_Auditar = False
+        _Param.Compra_Dirigida_Crea_Orden_Local = False
+
+        _Param.Imprimir_IVA_DL = False
+        _Param.Imprimir_Numero_Registro = False
+        _Param.Imprimir_Giro = False
+        _Param.Imprimir_Resolucion_Sistema = False
+        _Param.Imprimir_Serie_Resolucion_Caja = False
+        _Param.Imprimir_Resolucion_Caja_Encabezado = False
+        _Param.ImprimirComprobante_TranDia = False
+        _Param.ImprimirDUI_POS = False
+        _Param.ImprimirNIT_POS = False
+        _Param.Imprimir_NombreCorto = False
+        _Param.Imprimir_NombreCortoProforma = False
+        _Param.MontoMAX_ImprimeNIT = 0
+        _Param.Dias_Journal_Elec = 0
+
+        _Param.Estado_Prefactura_Movil = ""
 
         _Param.Num_Resolucion_Sistema = ""
         _Param.Fecha_Resolucion_Sistema = DateTime.Now
