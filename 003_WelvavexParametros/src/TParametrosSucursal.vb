@@ -257,6 +257,7 @@ Public Class TParametrosSucursal
             oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             If oData.Open Then
+                Me._MsgError = ""
                 Me.Load(CType(oData, TSql).Data)
                 If Me._MsgError <> "" Then
                     Throw New Exception(Me._MsgError)
@@ -287,6 +288,14 @@ Public Class TParametrosSucursal
             If Not oDel.Execute Then
                 Throw New Exception(CType(oDel, TSql).MSG_Error)
             End If
+            'Parametros del dashboard
+            Save(oData, ps_Hora_Apertura_Sucursal, Format(Me._Param.Hora_Apertura_Sucursal, "yyyy-MM-dd HH:mm:ss"))
+            Save(oData, ps_Hora_Cierre_Sucursal, Format(Me._Param.Hora_Cierre_Sucursal, "yyyy-MM-dd  HH:mm:ss"))
+            Save(oData, ps_Minutos_Aviso_Alerta, Me._Param.Minutos_Aviso_Alerta)
+            Save(oData, ps_Hora_Boletaje, Format(Me._Param.Hora_Boletaje, "yyyy-MM-dd HH:mm:ss"))
+            Save(oData, ps_Hora_Entrada_Local, Format(Me._Param.Hora_Entrada_Local, "yyyy-MM-dd HH:mm:ss"))
+            Save(oData, ps_Hora_Maxima_Sincronizacion, Format(Me._Param.Hora_Maxima_Sincronizacion, "yyyy-MM-dd HH:mm:ss"))
+            Save(oData, ps_Hora_Maxima_Calculo_Precio, Format(Me._Param.Hora_Maxima_Calculo_Precio, "yyyy-MM-dd HH:mm:ss"))
             Save(oData, ps_Apartado_Dias, Me._Param.Dias_Vencimiento_Apartado)
             Save(oData, ps_Apartado_Plazo_Dias_Extencion_Apto, Me._Param.Plazo_Dias_Extension_Apto)
             Save(oData, ps_Existencia_Apartado, CStr(CInt(Me._Param.Politica_Existencia_Apartado)))
@@ -581,12 +590,13 @@ Public Class TParametrosSucursal
                         Return False
                     End If
                 End If
+                Return True
             Else
                 Return False
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
