@@ -32,10 +32,11 @@ Public Class TSegBitacoraValidacionOpcion
             lQuery.Into("Menu_Id", New TValue(_Cols.Menu_Id))
             lQuery.Into("Opcion_Id", New TValue(_Cols.Opcion_Id))
             lQuery.Into("Usuario_Id", New TValue(_Cols.Usuario_Id))
-            ' The stored timestamp comes from the clock here, not from Col.Fecha_Validacion, so
-            ' Modify, Remove and ListKey can only find this row again with that exact stored
-            ' value, read back through ListKey or List.
-            lQuery.Into("Bitacora_Fecha_Validacion", New TValue(Now))
+            ' The stored timestamp comes from the clock here and is copied into
+            ' Col.Fecha_Validacion, so Modify, Remove and ListKey can find this row again
+            ' through Col.
+            _Cols.Fecha_Validacion = Now
+            lQuery.Into("Bitacora_Fecha_Validacion", New TValue(_Cols.Fecha_Validacion))
             lQuery.Into("Bitacora_Descripcion", New TValue(_Cols.Descripcion))
             lQuery.Into("Bitacora_Comentario", New TValue(_Cols.Comentario))
             lQuery.Into("Bitacora_Tipo_Documento", New TValue(_Cols.Tipo_Documento))
