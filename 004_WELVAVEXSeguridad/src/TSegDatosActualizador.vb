@@ -243,6 +243,7 @@ Public Class TSegDatosActualizador
                   If Not insert.Execute() Then
                      MENSAJES.Save_Msg(Me, insert.MSG_Error, "AsignarConfiguracionAll")
                      _MsgError = insert.MSG_Error
+                     Return False
                   End If
                Next
             Else
@@ -350,6 +351,7 @@ Public Class TSegDatosActualizador
                      If Not insert.Execute() Then
                         MENSAJES.Save_Msg(Me, insert.MSG_Error, "AsignarConfiguracionxSucursal")
                         _MsgError = insert.MSG_Error
+                        Return False
                      End If
                   Next
                Else
@@ -471,7 +473,7 @@ Public Class TSegDatosActualizador
 #Region "CriptografiaLocal"
    Private Function Encriptar(ByVal Clave As String) As String
       Dim sNx As String = ""
-      Dim lNx As Integer = Len(Trim(Clave))
+      Dim lNx As Integer = Len(Clave)
       For sh As Integer = 1 To lNx
          sNx = Trim(Str(Len(Trim(Str(Asc(Mid$(Clave, sh, 1)))) * 2))) + Trim(Str(Asc(Mid$(Clave, sh, 1)))) + sNx
       Next
