@@ -346,8 +346,8 @@ Namespace WELVAVEX.Seguridad
                     Return Sql.Data.Rows(0).Item("Maximo") + 1
                 End If
             End If
-            ' Reached only when the query fails to open; it then also returns 1.
-            Return 1
+            ' Reached only when the query fails to open; its error is then raised to the caller.
+            Throw New Exception(Sql.MSG_Error)
         End Function
 #End Region
 
