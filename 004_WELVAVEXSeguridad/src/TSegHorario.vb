@@ -79,7 +79,7 @@ Namespace WELVAVEX.Seguridad
             Try
 
                 If Validar_Seg_Horario_x_Usuario() Then
-                    BorrarDetalle()
+                    If Not BorrarDetalle() Then Return False
                     Dim objsql As New TDelete(_Transaccion.Conexion)
                     objsql.Table = "Seg_Horario"
 
@@ -191,10 +191,10 @@ Namespace WELVAVEX.Seguridad
                     _Cols.Fecha_Final = pDatos.Tables("Encabezado").Rows(0).Item("Horario_Fecha_Final")
 
                     If _Cols.Horario_Id = 0 Then
-                        Insert()
+                        If Not Insert() Then Return False
                     Else
-                        BorrarDetalle()
-                        Modify()
+                        If Not BorrarDetalle() Then Return False
+                        If Not Modify() Then Return False
                     End If
 
                     For Each dr As DataRow In pDatos.Tables("Detalle").Rows
@@ -307,10 +307,12 @@ Namespace WELVAVEX.Seguridad
                     Return True
                 Else
                     WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, objsql.MSG_Error, "BorrarDetalle")
+                    _MsgError = objsql.MSG_Error
                     Return False
                 End If
             Catch ex As Exception
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+                _MsgError = ex.Message
                 Return False
             End Try
         End Function
