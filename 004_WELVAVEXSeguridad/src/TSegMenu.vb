@@ -600,7 +600,9 @@ Public Class TSegMenu
                         Return False
                     End If
                 Else
-                    Return True
+                    Save_Msg(Me, .MSG_Error, "Seg_Lista_Menu_Usuarios")
+                    _MsgError = .MSG_Error
+                    Return False
 
                 End If
             End With
@@ -823,7 +825,7 @@ Public Class TSegMenu
                     .Table = "Seg_Menu_Opciones"
                     .SetValue("Opcion_Validar", New TValue(nValor))
                     .Where(New TField("Modulo_Id"), CInt(0), New TValue(drPermiso("Modulo_Id")))
-                    .Where(New TField("Menu_Id"), CInt(0), New TValue(drPermiso("Rol_Id")))
+                    .Where(New TField("Menu_Id"), CInt(0), New TValue(drPermiso("Menu_Id")))
                     .Where(New TField("Opcion_Id"), CInt(0), New TValue(drPermiso("Opcion_Id")))
 
                     If Not .Execute Then
@@ -1317,7 +1319,10 @@ Public Class TSegMenu
                     .Into("Rol_Id", New TValue(rowMenu("Rol_Id")))
                     .Into("Usuario_Id", New TValue(rowMenu("Usuario_Id")))
                     .Into("MxU_Fec_Actualizacion", New TValue(Now))
-                    .Execute()
+                    If Not .Execute() Then
+                        _MsgError = .MSG_Error
+                        Return False
+                    End If
                     ' Clear resets the reused TInsert so each row starts with only its own
                     ' columns.
                     .Clear()
@@ -1491,21 +1496,26 @@ Public Class TSegMenu
     End Function
     'Inserta en pDt todos los nuevos permisos
     Private Function Insertar_Menu_x_Rol(pDt As DataTable) As Boolean
-        ' Inserts each row of pDt as a role grant with the current time. No existence check is
-        ' made here; the caller has already removed grants that are not in pDt.
+        ' Inserts each row of pDt as a role grant with the current time. Rows already granted are
+        ' skipped; the caller has already removed grants that are not in pDt.
         Dim pRow As DataRow = Nothing
         Try
             'Inserta a seg_menu_x_rol
             Dim QInsert As New TInsert(_Transaccion.Conexion)
 
             For Each pRow In pDt.Rows
+                If ExisteMenuXRol_Modulo(CInt(pRow("Modulo_Id")), CInt(pRow("Menu_Id")), CInt(pRow("Rol_Id"))) Then Continue For
                 With QInsert
                     .Table = "Seg_Menu_x_Rol"
                     .Into("Modulo_Id", New TValue(pRow("Modulo_Id")))
                     .Into("Menu_Id", New TValue(pRow("Menu_Id")))
                     .Into("Rol_Id", New TValue(pRow("Rol_Id")))
                     .Into("MxR_Fec_Actualizacion", New TValue(Now))
-                    .Execute()
+                    If Not .Execute() Then
+                        Save_Msg(Me, .MSG_Error, "Insertar_Menu_x_Rol")
+                        _MsgError = .MSG_Error
+                        Return False
+                    End If
                     ' Clear resets the reused TInsert so the next row does not inherit this row's
                     ' columns.
                     .Clear()
@@ -1517,6 +1527,18 @@ Public Class TSegMenu
             _MsgError = ex.Message
             Return False
         End Try
+    End Function
+
+    Private Function ExisteMenuXRol_Modulo(ByVal pModulo_Id As Integer, ByVal pMenu_Id As Integer, ByVal pRol_Id As Integer) As Boolean
+        Dim QMenu As New TQuery(_Transaccion.Conexion)
+        With QMenu
+            .Selected(New TField("Menu_Id"))
+            .From(New TFrom("Seg_Menu_x_Rol", True))
+            .Where(New TField("Modulo_Id"), 0, New TValue(pModulo_Id))
+            .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
+            .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+            Return .Open AndAlso .RowCount > 0
+        End With
     End Function
 
     'Verifica que se hereden todos los permisos a sus hijos
