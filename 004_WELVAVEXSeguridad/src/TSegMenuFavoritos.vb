@@ -187,6 +187,7 @@ Public Class TSegMenuFavoritos
             s.OrdenBy("A", "Menu_Nombre", TipoOrden.ASC)
             If s.Open Then
                 _Eof = s.RowCount <= 0
+                Clear()
                 _Data.Tables.Add(s.Data)
                 _MsgError = ""
                 _Cols.Initialize()
@@ -233,6 +234,8 @@ Public Class TSegMenuFavoritos
             _Cols.Modulo_Id = .Item("Modulo_Id")
             _Cols.Menu_Id = .Item("Menu_Id")
             _Cols.Usuario_Id = .Item("Usuario_Id")
+            _Cols.Grupo_Id = .Item("Menu_Grupo")
+            _Cols.Grupo_Nombre = .Item("Menu_Grupo_Nombre")
             _Cols.Nombre = .Item("Menu_Nombre")
             _Cols.Url = .Item("Menu_Url")
             _Cols.Imagen = .Item("Menu_Imagen")
