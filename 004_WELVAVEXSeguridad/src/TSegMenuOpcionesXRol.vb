@@ -132,10 +132,10 @@ Public Class TSegMenuOpcionesXRol
             Sql.Selected(New TField("A", "Opcion_Id"))
             Sql.Selected(New TField("A", "Rol_Id"))
             Sql.From(New TFrom("seg_menu_opciones_x_rol", "A", True))
-            Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Modulo_Id))
-            Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Menu_Id))
-            Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Opcion_Id))
-            Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Rol_Id))
+            If _Cols.Modulo_Id <> 0 Then Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Modulo_Id))
+            If _Cols.Menu_Id <> 0 Then Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Menu_Id))
+            If _Cols.Opcion_Id <> 0 Then Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Opcion_Id))
+            If _Cols.Rol_Id <> 0 Then Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Rol_Id))
 
             If Sql.Open Then
                 ' Returns True even when no rows match, so callers must check Eof. Col is reset
