@@ -206,6 +206,7 @@ Public Class TSegMenuOpcionesXUsuario
                 ' Insert leaves the column out.
                 Comm.Into("Opcion_Fec_Actualizacion", New TValue(Now))
                 If Not Comm.Execute Then
+                    _MsgError = Comm.MSG_Error
                     Comm.Clear()
                     Throw New Exception(_MsgError)
                 Else
@@ -356,6 +357,7 @@ Public Class TSegMenuOpcionesXUsuario
                 objDelete.Where(New TField("Rol_Id"), OperadoresFiltros.Self_Igual, New TValue(item.Item("Rol_Id")))
                 objDelete.Where(New TField("Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(item.Item("Usuario_Id")))
                 If Not objDelete.Execute Then
+                    _MsgError = objDelete.MSG_Error
                     objDelete.Clear()
                     Throw New Exception(_MsgError)
                 Else
@@ -372,6 +374,7 @@ Public Class TSegMenuOpcionesXUsuario
                 objInsert.Into("Rol_Id", New TValue(rsMenu("Rol_Id")))
                 objInsert.Into("Usuario_Id", New TValue(rsMenu("Usuario_Id")))
                 If Not objInsert.Execute Then
+                    _MsgError = objInsert.MSG_Error
                     objInsert.Clear()
                     Throw New Exception(_MsgError)
                 Else
