@@ -308,24 +308,24 @@ Public Class TSegMenuOpcionesXUsuarioPermiso
                     Dim Reg As New TRegSegMenuOpcionesXUsuarioPermiso
 
                     ' Rows with a null Usuario_Id are skipped. Every other row goes through the
-                    ' casts below, so a null in any other column throws and the whole call returns
-                    ' Nothing. That includes a name from a left join that found no match.
+                    ' conversions below. A null name or document column becomes an empty string; a
+                    ' null in any other column throws and the whole call returns Nothing.
                     If IsDBNull(Row("Usuario_Id")) Then
                     Else
 
                         Reg.Consecutivo = CType(Row("Consecutivo"), Int32)
                         Reg.Opcion_Estado = CType(Row("Opcion_Estado"), String)
                         Reg.Modulo_Id = CType(Row("Modulo_Id"), Int32)
-                        Reg.Modulo_Nombre = CType(Row("Modulo_Nombre"), String)
+                        Reg.Modulo_Nombre = Row("Modulo_Nombre").ToString()
                         Reg.Opcion_Fec_Solicita = CType(Row("Opcion_Fec_Solicita"), Date)
                         Reg.Menu_Id = CType(Row("Menu_Id"), Int32)
-                        Reg.Menu_Nombre = CType(Row("Menu_Nombre"), String)
+                        Reg.Menu_Nombre = Row("Menu_Nombre").ToString()
                         Reg.Opcion_Id = CType(Row("Opcion_Id"), Int32)
-                        Reg.Opcion_Nombre = CType(Row("Opcion_Nombre"), String)
+                        Reg.Opcion_Nombre = Row("Opcion_Nombre").ToString()
                         Reg.Usuario_Id = CType(Row("Usuario_Id"), Int32)
-                        Reg.Usuario_Nombre = CType(Row("Usuario_Nombre"), String)
-                        Reg.Opcion_Documento_Llave = CType(Row("Opcion_Documento_Llave"), String)
-                        Reg.Opcion_Documento_Referencia = CType(Row("Opcion_Documento_Referencia"), String)
+                        Reg.Usuario_Nombre = Row("Usuario_Nombre").ToString()
+                        Reg.Opcion_Documento_Llave = Row("Opcion_Documento_Llave").ToString()
+                        Reg.Opcion_Documento_Referencia = Row("Opcion_Documento_Referencia").ToString()
 
                         ColList.Add(Reg)
                     End If
