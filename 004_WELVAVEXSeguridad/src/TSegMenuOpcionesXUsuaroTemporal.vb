@@ -312,20 +312,20 @@ Public Class TSegMenuOpcionesXUsuaroTemporal
                     ' shorter than RowCount.
                     If IsDBNull(y.Item("Usuario_Id")) Then
                     Else
-                        ' CInt, CStr and CDate throw on DBNull. If any of these columns is null,
-                        ' including a name missing from a LEFT join, the whole call ends in the
-                        ' Catch and returns Nothing instead of a partial list.
+                        ' CInt, CStr and CDate throw on DBNull. The names, which a LEFT join can
+                        ' leave null, are read with ToString and become empty. If any other column
+                        ' is null, the whole call ends in the Catch and returns Nothing.
                         MySegMenuOpcionesXUsuarioTemporal.Consecutivo = CInt(y.Item("Consecutivo"))
                         MySegMenuOpcionesXUsuarioTemporal.Opcion_Estado = CStr(y.Item("Opcion_Estado"))
                         MySegMenuOpcionesXUsuarioTemporal.Modulo_Id = CInt(y.Item("Modulo_Id"))
-                        MySegMenuOpcionesXUsuarioTemporal.Modulo_Nombre = CStr(y.Item("Modulo_Nombre"))
+                        MySegMenuOpcionesXUsuarioTemporal.Modulo_Nombre = y.Item("Modulo_Nombre").ToString()
                         MySegMenuOpcionesXUsuarioTemporal.Opcion_Fec_Solicita = CDate(y.Item("Opcion_Fec_Solicita"))
                         MySegMenuOpcionesXUsuarioTemporal.Menu_Id = CInt(y.Item("Menu_Id"))
-                        MySegMenuOpcionesXUsuarioTemporal.Menu_Nombre = CStr(y.Item("Menu_Nombre"))
+                        MySegMenuOpcionesXUsuarioTemporal.Menu_Nombre = y.Item("Menu_Nombre").ToString()
                         MySegMenuOpcionesXUsuarioTemporal.Opcion_Id = CInt(y.Item("Opcion_Id"))
-                        MySegMenuOpcionesXUsuarioTemporal.Opcion_Nombre = CStr(y.Item("Opcion_Nombre"))
+                        MySegMenuOpcionesXUsuarioTemporal.Opcion_Nombre = y.Item("Opcion_Nombre").ToString()
                         MySegMenuOpcionesXUsuarioTemporal.Usuario_Id = CInt(y.Item("Usuario_Id"))
-                        MySegMenuOpcionesXUsuarioTemporal.Usuario_Nombre = CStr(y.Item("Usuario_Nombre"))
+                        MySegMenuOpcionesXUsuarioTemporal.Usuario_Nombre = y.Item("Usuario_Nombre").ToString()
                         MySegMenuOpcionesXUsuarioTemporal.Opcion_Documento_Llave = CStr(y.Item("Opcion_Documento_Llave"))
                         MySegMenuOpcionesXUsuarioTemporal.Opcion_Documento_Referencia = CStr(y.Item("Opcion_Documento_Referencia"))
                         listaResultado.Add(MySegMenuOpcionesXUsuarioTemporal)
