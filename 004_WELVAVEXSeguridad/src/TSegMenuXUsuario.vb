@@ -207,7 +207,7 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
                     vDataTable = Q.Data
                 End If
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(Q.MSG_Error)
             End If
             Lista = vDataTable
         Catch ex As Exception
