@@ -102,7 +102,7 @@ Namespace WELVAVEX.Seguridad
                 Dim Registros As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
                 Registros.Table = "Seg_Rol"
                 Registros.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
-                If Not Registros.Execute() Then Throw New Exception(_MsgError)
+                If Not Registros.Execute() Then Throw New Exception(Registros.MSG_Error)
                 Return True
             Catch ex As Exception
                 MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
@@ -247,12 +247,12 @@ Namespace WELVAVEX.Seguridad
                 If Qry.Open() Then
                     _Eof = Qry.RowCount <= 0
                     ' Clear comes first, so "Localizaciones" is the first table and "Asociadas"
-                    ' the second. Any later failure of ObtenerLocalizacionesAsociadas is not
-                    ' passed on, and the method still returns True.
+                    ' the second. A later failure of ObtenerLocalizacionesAsociadas makes the
+                    ' method return False.
                     Clear()
                     Qry.Data.TableName = "Localizaciones"
                     _Data.Tables.Add(Qry.Data)
-                    ObtenerLocalizacionesAsociadas(pRol_Id)
+                    If Not ObtenerLocalizacionesAsociadas(pRol_Id) Then Return False
                     _MsgError = "" : _Cols.Initialize()
                     Return True
                 Else
@@ -416,7 +416,8 @@ Namespace WELVAVEX.Seguridad
                         _Data.Tables.Add(Qr.Data)
                         Return True
                     Else
-                        MENSAJES.Metodos.Save_Msg(Me, Qry.MSG_Error, "Lista_Con_Roles")
+                        MENSAJES.Metodos.Save_Msg(Me, Qr.MSG_Error, "Lista_Con_Roles")
+                        _MsgError = Qr.MSG_Error
                         Return False
                     End If
                 Else
@@ -488,6 +489,8 @@ Namespace WELVAVEX.Seguridad
                     If Qry.Data.Rows.Count > 0 Then
                         Throw New Exception("No se puede eliminar el Rol porque esta asociado a uno o más roles.")
                     End If
+                Else
+                    Throw New Exception(Qry.MSG_Error)
                 End If
 
                 Dim Qry2 As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -912,6 +915,7 @@ Namespace WELVAVEX.Seguridad
                     _MsgError = "" : _Cols.Initialize()
                     Return True
                 Else
+                    _MsgError = Qry.MSG_Error
                     Return False
                 End If
 
@@ -992,7 +996,9 @@ Namespace WELVAVEX.Seguridad
                         Return False
                     End If
                 Else
-                    Return True
+                    MENSAJES.Metodos.Save_Msg(Me, Qry.MSG_Error, "Seg_Rol_Obtener_Localizacion_X_Sucursal_Lista_Usuarios")
+                    _MsgError = Qry.MSG_Error
+                    Return False
                 End If
             Catch ex As Exception
                 MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
