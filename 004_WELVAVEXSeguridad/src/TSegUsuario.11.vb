@@ -139,8 +139,8 @@ Partial Public Class TSegUsuario
                 _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Row("Suc_Id")))
                 _Query.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Row("Vendedor_Id")))
                 ' Several users can share the same seller and branch, so the link is inserted only
-                ' when the query finds no existing row. If Open returns False, the link is neither
-                ' checked nor created, and the row carries on without an error.
+                ' when the query finds no existing row. If Open returns False, the row fails with an
+                ' error and the whole transaction is rolled back.
                 If _Query.Open Then
                     If _Query.RowCount = 0 Then
                         _Insert.Table = "Vendedor_x_Sucursal"
@@ -155,6 +155,8 @@ Partial Public Class TSegUsuario
                         _Bitacora.Col.Bit_Descripcion = "Se asocia sucursal vs vendedor – Método de Alta Masiva"
                         _Bitacora.Insert()
                     End If
+                Else
+                    Throw New Exception("Error al crear el usuario con nombre: " & _RegSegUsuario.Nombre & ", fallo en asignar vendedor a la sucursal, línea número: " & pDatos.Rows.IndexOf(_Row) + 2)
                 End If
 
                 _Insert.Clear()
@@ -424,7 +426,7 @@ Partial Public Class TSegUsuario
             _Delete.Clear()
             _Delete.Table = "Seg_Cadena_x_Usuario"
             _Delete.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            If Not _Delete.Execute() Then Throw New Exception(Me.MSG_Error)
+            If Not _Delete.Execute() Then Throw New Exception(_Delete.MSG_Error)
             _Bitacora.Col.Bit_Tipo_Cambio = "CADENA"
             _Bitacora.Col.Bit_Descripcion = "Se desligan Cadenas – Política al Eliminar usuario"
             _Bitacora.Insert()
@@ -433,7 +435,7 @@ Partial Public Class TSegUsuario
             _Delete.Clear()
             _Delete.Table = "Seg_Empresa_x_Usuario"
             _Delete.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            If Not _Delete.Execute() Then Throw New Exception(Me.MSG_Error)
+            If Not _Delete.Execute() Then Throw New Exception(_Delete.MSG_Error)
             _Bitacora.Col.Bit_Tipo_Cambio = "EMPRESA"
             _Bitacora.Col.Bit_Descripcion = "Se desligan Empresas – Política al Eliminar usuario"
             _Bitacora.Insert()
