@@ -170,6 +170,7 @@ Partial Public Class TSegUsuario
                     ' in the same call.
                     If .Cuenta_Bloqueada And .Cuenta_Bloqueada_Hasta < Now Then
                         DesBloqueoCuentaXIntenoFallido()
+                        Qry.Data.Rows(0).Item("Usuario_Intento") = 0
                     End If
 
                     If .Usuario_Eliminado Then
@@ -204,10 +205,10 @@ Partial Public Class TSegUsuario
 
                                 If Tparam.Col.Bloquear_Cuenta_Intentos_Fallidos Then
 
-                                    ' The lock happens only when the new count equals the limit
-                                    ' exactly. On that path the counter is not written with the
+                                    ' The lock happens when the new count reaches or passes the
+                                    ' limit. On that path the counter is not written with the
                                     ' new value.
-                                    If Tparam.Col.Cantidad_Intentos_Fallidos = Nuevo_Intento_Valor Then
+                                    If Tparam.Col.Cantidad_Intentos_Fallidos <= Nuevo_Intento_Valor Then
 
                                         BloqueoCuentaXIntenoFallido(Tparam.Col.Tiempo_Bloqueo)
                                         _Cols.Mensaje = "Ha excedido la cantidad máxima de intentos de logueo.  Su cuenta será bloqueada durante los siguientes " & Tparam.Col.Tiempo_Bloqueo.ToString & " minutos."
@@ -342,7 +343,8 @@ Partial Public Class TSegUsuario
             End If
 
         Catch ex As Exception
-            ' Exceptions return False without recording a message.
+            ' Exceptions are recorded and return False.
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "PV_Valida_Acceso_Transaccional_Administrativo")
             Return False
         End Try
 
@@ -385,7 +387,8 @@ Partial Public Class TSegUsuario
             End If
 
         Catch ex As Exception
-            ' Exceptions return False without recording a message.
+            ' Exceptions are recorded and return False.
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Validar_Permisos")
             Return False
         End Try
     End Function
