@@ -116,9 +116,9 @@ Partial Public Class TSegUsuario
                         ' locked. With 1 stored it is 2 and the message reads "2 de 3".
                         vIntento = mConsulta.Data.Rows(0).Item("Usuario_Intento") + 1
                         If prmSeguridad.Col.Bloquear_Cuenta_Intentos_Fallidos Then
-                            ' The lock is triggered only when the new count equals the limit
-                            ' exactly.
-                            If prmSeguridad.Col.Cantidad_Intentos_Fallidos = vIntento Then
+                            ' The lock is triggered when the new count reaches or passes the
+                            ' limit.
+                            If prmSeguridad.Col.Cantidad_Intentos_Fallidos <= vIntento Then
                                 BloqueoCuentaXIntenoFallido(prmSeguridad.Col.Tiempo_Bloqueo)
                                 _Cols.Mensaje = "Ha excedido la cantidad máxima de intentos de logueo.  Su cuenta será bloqueada durante los siguientes " & prmSeguridad.Col.Tiempo_Bloqueo.ToString & " minutos."
                                 Return True
