@@ -120,7 +120,7 @@ Namespace WELVAVEX.Seguridad
             Dim retorno As Byte() = New Byte(s.Length - 1) {}
             Dim i As Short
             For Each c As Char In s.ToCharArray()
-                retorno(i) = AscW(c)
+                retorno(i) = CByte(AscW(c) And &HFF)
                 i += 1S
             Next
             Return retorno
@@ -285,8 +285,8 @@ Namespace WELVAVEX.Seguridad
             _Cols.Initialize()
             With _Data.Tables(0).Rows(0)
                 _Cols.Rol_Id = .Item("Rol_Id")
-                _Cols.Usuario_Id = .Item("Rol_Nombre")
-                _Cols.Fec_Actualizacion = .Item("Fec-Actualizacion")
+                _Cols.Usuario_Id = .Item("Usuario_Id")
+                _Cols.Fec_Actualizacion = .Item("Fec_Actualizacion")
             End With
         End Sub
 
