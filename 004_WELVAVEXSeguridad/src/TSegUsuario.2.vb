@@ -56,11 +56,11 @@ Partial Public Class TSegUsuario
             If ssql.Open Then
                 If ssql.RowCount > 0 Then
 
-                    ' The role is looked up with the Rol_Id already held in _Cols when the call is
-                    ' made. A value of 0 means no role is associated.
-                    If _Cols.Rol_Id <> 0 Then
+                    ' The role is looked up with the Rol_Id of the queried row. A value of 0 means
+                    ' no role is associated.
+                    If CInt(ssql.Data.Rows(0)("Rol_Id")) <> 0 Then
                         Dim RolNegocio = New TSegRol(_Transaccion.Conexion)
-                        RolNegocio.Col.Rol_Id = _Cols.Rol_Id
+                        RolNegocio.Col.Rol_Id = CInt(ssql.Data.Rows(0)("Rol_Id"))
                         If RolNegocio.ListKey() Then
                             ssql.Data.Rows(0)("Rol_Nombre") = RolNegocio.Col.Nombre
                         End If
@@ -198,7 +198,7 @@ Partial Public Class TSegUsuario
                 ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igualar, New TValue(Param.Rol))
             End If
             If Param.TipoFiltro = TParam.Id Then
-                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
+                ssql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
             End If
@@ -348,9 +348,8 @@ Partial Public Class TSegUsuario
                 .Where(New TField("A", "Token"), OperadoresFiltros.Igualar, New TValue(pLlave))
 
                 If ssql.Open Then
-                    ' When no connection has this token, the method still returns True and _Cols
-                    ' keeps its previous value. Callers cannot tell a missing token from a found
-                    ' one by the return value.
+                    ' When no connection has this token, _Cols is reset and the method returns
+                    ' False.
                     If ssql.RowCount > 0 Then
                         ' Only the id, name, login and role are set on the new record. Any other
                         ' field of _Cols is left at its default after the assignment. If several
@@ -362,6 +361,10 @@ Partial Public Class TSegUsuario
                                                                     .Rol_Id = A("Rol_Id")}).FirstOrDefault()
 
                         _Cols = mUsuario
+                    Else
+                        _MsgError = "No hay datos"
+                        _Cols.Initialize()
+                        Return False
                     End If
 
                 Else
