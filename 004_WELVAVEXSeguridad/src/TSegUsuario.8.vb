@@ -134,7 +134,7 @@ Partial Public Class TSegUsuario
             ' reader and the connection on every path.
             Using Conn As New SqlConnection(_Transaccion.Conexion.StringDeConexion)
 
-                Dim Cmd As New SqlClient.SqlCommand("Select Usuario_Id,Usuario_Login,Usuario_Password,Rol_Id, Usuario_Nombre, Usuario_Fecha_Exp_Pw, Usuario_Corporativo, Usuario_Email,Usuario_Expira,Usuario_Forzar_Politica_Pw,Usuario_Muestra_Costos,Usuario_Cuenta_Deshabilitada,Usuario_Cuenta_Bloqueada_Hasta,Usuario_Cuenta_Bloqueada,Usuario_Cambiar_Pw_Siguiente_Ingreso,Usuario_Puede_Cambiar_Pw, Usuario_Huella1_Varbinary Huella1_Varbinar, Usuario_Huella2_Varbinary Huella2_Varbinar From dbo.Seg_Usuario  WITH(NOLOCK)  where Usuario_Huella1_Varbinary <> '' Order by Usuario_Nombre Asc", Conn)
+                Dim Cmd As New SqlClient.SqlCommand("Select Usuario_Id,Usuario_Login,Usuario_Password,Rol_Id, Usuario_Nombre, Usuario_Fecha_Exp_Pw, Usuario_Corporativo, Usuario_Email,Usuario_Expira,Usuario_Forzar_Politica_Pw,Usuario_Muestra_Costos,Usuario_Cuenta_Deshabilitada,Usuario_Cuenta_Bloqueada_Hasta,Usuario_Cuenta_Bloqueada,Usuario_Cambiar_Pw_Siguiente_Ingreso,Usuario_Puede_Cambiar_Pw,Usuario_Intento, Usuario_Huella1_Varbinary Huella1_Varbinar, Usuario_Huella2_Varbinary Huella2_Varbinar From dbo.Seg_Usuario  WITH(NOLOCK)  where Usuario_Huella1_Varbinary <> '' Order by Usuario_Nombre Asc", Conn)
                 Cmd.Connection.Open()
                 Using Reader As SqlClient.SqlDataReader = Cmd.ExecuteReader
                     With Reader
