@@ -79,6 +79,7 @@ Partial Public Class TSegUsuario
                     _Cols.Usuario_Id = Qs.Data.Rows(0)("Id")
                     _Cols.Nombre = Qs.Data.Rows(0)("Nombre")
                     _Cols.Email = Qs.Data.Rows(0)("Correo")
+                    _Cols.Mensaje = ""
                     Return True
                 Else
                     _Cols.Mensaje = ""
@@ -220,6 +221,7 @@ Partial Public Class TSegUsuario
 
             Else
                 Save_Msg(Me, _Query.MSG_Error, "ListXNombreEmpresa")
+                _MsgError = _Query.MSG_Error
                 Return False
 
             End If
