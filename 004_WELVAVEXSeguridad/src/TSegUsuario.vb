@@ -124,7 +124,7 @@ Namespace WELVAVEX.Seguridad
                 Bitacora.Col.Usuario_Id = Col.Usuario_Id
                 Bitacora.Col.Bit_Tipo_Cambio = "CAMBIO"
                 Bitacora.Col.Bit_Descripcion = "Se crea usuario – Método de clonación"
-                Bitacora.Insert()
+                If Not Bitacora.Insert() Then Throw New Exception(Bitacora.MSG_Error)
 
                 ''Se agrega la configuracion del usuario
                 If Not Insertar_Horario_x_Usuario() Then Throw New Exception(_MsgError)
@@ -135,7 +135,7 @@ Namespace WELVAVEX.Seguridad
                     If Not AsociarRolesUsuarioClon(pUsuarioHereda) Then Throw New Exception(_MsgError)
                     Bitacora.Col.Bit_Tipo_Cambio = "ROLES"
                     Bitacora.Col.Bit_Descripcion = "Se asocian roles – Método de clonación"
-                    Bitacora.Insert()
+                    If Not Bitacora.Insert() Then Throw New Exception(Bitacora.MSG_Error)
                 End If
 
                 ' Chains, companies and branches are copied in this order and logged as one
@@ -147,14 +147,14 @@ Namespace WELVAVEX.Seguridad
 
                     Bitacora.Col.Bit_Tipo_Cambio = "SUCURSALES"
                     Bitacora.Col.Bit_Descripcion = "Se asocian sucursales – Método de clonación"
-                    Bitacora.Insert()
+                    If Not Bitacora.Insert() Then Throw New Exception(Bitacora.MSG_Error)
                 End If
 
                 If pAsociarPermisos Then
                     If Not AsociarPermisosUsuarioClon(pUsuarioHereda) Then Throw New Exception(_MsgError)
                     Bitacora.Col.Bit_Tipo_Cambio = "OPCIONES"
                     Bitacora.Col.Bit_Descripcion = "Se asocian permisos – Método de clonación"
-                    Bitacora.Insert()
+                    If Not Bitacora.Insert() Then Throw New Exception(Bitacora.MSG_Error)
                 End If
 
                 _Transaccion.Commit()
@@ -364,7 +364,7 @@ Namespace WELVAVEX.Seguridad
                 ' column references do not resolve.
                 Insertar.From(New TFrom(Query, "A"))
 
-                If Not Insertar.Execute Then Return False
+                If Not Insertar.Execute Then Throw New Exception(Insertar.MSG_Error)
 
                 Return True
             Catch ex As Exception
@@ -460,6 +460,24 @@ Namespace WELVAVEX.Seguridad
 
                 Eliminar.Clear()
                 Eliminar.Table = "Seg_Sucursal_x_Usuario"
+                Eliminar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
+
+                If Not Eliminar.Execute Then
+                    _MsgError = Eliminar.MSG_Error
+                    Throw New Exception(MyBase.MSG_Error)
+                End If
+                Eliminar.Clear()
+
+                Eliminar.Table = "Seg_Usuario_x_Rol"
+                Eliminar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
+
+                If Not Eliminar.Execute Then
+                    _MsgError = Eliminar.MSG_Error
+                    Throw New Exception(MyBase.MSG_Error)
+                End If
+                Eliminar.Clear()
+
+                Eliminar.Table = "Seg_Cadena_x_Usuario"
                 Eliminar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
                 If Not Eliminar.Execute Then
