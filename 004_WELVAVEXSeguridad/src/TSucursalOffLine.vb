@@ -587,7 +587,7 @@ Namespace WELVAVEX.Seguridad
                     End If
 
                     ' Filtro Sucursales en Cache
-                    .Where(New TField("E", "Suc_Id"), OperadoresFiltros.EstaEnQuery, New TField("select Suc_id from Sucursal_Offline where Emp_Id = " & Param.Empresa))
+                    .Where(New TField("E", "Suc_Id"), OperadoresFiltros.NoEsta, New TField("select Suc_id from Sucursal_Offline where Emp_Id = " & Param.Empresa))
 
                     ' Ordenamiento
                     .OrdenBy(New TField("A", "Emp_Nombre"))
