@@ -351,6 +351,7 @@ Public Class TAsientos
     Public Function Actualizar_Referencia_SAP() As Boolean
         Try
             Dim Sql As New TUpdate(Me._Transaccion.Conexion)
+            Dim lbTodoOk As Boolean = True
 
             For Each reg In Me._Cols
                 ' Clear runs before each entry so that the values and conditions of the previous
@@ -370,16 +371,17 @@ Public Class TAsientos
                 Sql.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(reg.Asiento_Tipo))
                 Sql.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(reg.Asiento_Id))
 
-                ' A failed update is logged and the loop goes on. The function still returns True,
+                ' A failed update is logged and the loop goes on. The function then returns False,
                 ' and _MsgError keeps only the last failure.
                 If Not Sql.Execute Then
                     Metodos.Save_Msg(Me, Sql.MSG_Error, "List")
                     Me._MsgError = Sql.MSG_Error
+                    lbTodoOk = False
                 End If
 
             Next
 
-            Return True
+            Return lbTodoOk
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
