@@ -66,7 +66,7 @@ Public Class TCompras
             ' dated on the 1st and the 15th and an entry on the 20th, the subquery gives the 15th
             ' and only that row passes. Because this is an inner join, an entry with no rate dated
             ' on or before its date is not listed.
-            oJoin5.Where(New AccesoDatos.TField("Mon", "Fecha_Id"), AccesoDatos.OperadoresFiltros.Mayor_Igual, New AccesoDatos.TConjunto("(   SELECT Max(AA.Fecha_Id) FROM Moneda_Cambio AA WHERE AA.Emp_ID =  Mon.Emp_id  AND AA.Moneda_ID = Mon.Moneda_id and AA.Fecha_Id <= A.Entrada_Fecha )"))
+            oJoin5.Where(New AccesoDatos.TField("Mon", "Fecha_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TConjunto("(   SELECT Max(AA.Fecha_Id) FROM Moneda_Cambio AA WHERE AA.Emp_ID =  Mon.Emp_id  AND AA.Moneda_ID = Mon.Moneda_id and AA.Fecha_Id <= A.Entrada_Fecha )"))
 
             Dim oSql As AccesoDatos.TQuery
             oSql = New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -419,9 +419,10 @@ Public Class TCompras
         Try
             Dim oModify As AccesoDatos.TUpdate
             oModify = New AccesoDatos.TUpdate((_Transaccion.Conexion))
+            Dim lCorrecto As Boolean = True
 
-            ' A failed update is logged and the loop goes on, so the function still returns True.
-            ' _MsgError holds the last failure, and only an exception returns False.
+            ' A failed update is logged and the loop goes on, and the function then returns False.
+            ' _MsgError holds the last failure.
             For Each oFactura As AccesoTablas.TRegSAPCompraEncabezado In _Cols
                 oModify.Clear()
                 oModify.Table = "SAP_Entrada_Encabezado"
@@ -438,10 +439,11 @@ Public Class TCompras
                 If Not oModify.Execute Then
                     MENSAJES.Metodos.Save_Msg(Me, oModify.MSG_Error, "List")
                     _MsgError = oModify.MSG_Error
+                    lCorrecto = False
                 End If
 
             Next
-            Return True
+            Return lCorrecto
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
