@@ -139,6 +139,8 @@ Public Class TDeposito
                     _Cols.Add(oEnc)
                 Next
 
+                _Eof = (Cmd.RowCount <= 0)
+
                 Return True
             Else
                 Metodos.Save_Msg(Me, Cmd.MSG_Error, "List")
@@ -201,7 +203,7 @@ Public Class TDeposito
                 Cmd.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TValue(pEncabezado.Moneda_id))
 
                 If Cmd.Open() Then
-                    If Cmd.Rowcount > 0 Then
+                    If Cmd.Rowcount > 0 AndAlso Not IsDBNull(Cmd.Data.Rows(0)("Pago_Total")) AndAlso Not IsDBNull(Cmd.Data.Rows(0)("Monto")) AndAlso CDbl(Cmd.Data.Rows(0)("Pago_Total")) <> 0 Then
                         Dim oDet2 As New TRegSAPDepositoDetalleFormaPago
                         oDet2.TipoPago = EReciboFormaPago.Efectivo
                         oDet2.Cuenta = DameCuenta(pEncabezado, oDet2.TipoPago, 0, 0)
@@ -254,6 +256,8 @@ Public Class TDeposito
                     Cmd.Selected(New TValue(1, "Pago_Numero"))
                     Cmd.Selected(New TValue(1, "Pago_Cuenta"))
                     Cmd.Selected(New TSum(New TField("C", "Pago_Total_Moneda"), "Pago_Total"))
+                    Cmd.GroupBy("B", "Codigo_Interfaz")
+                    Cmd.GroupBy("B", "Banco_Nombre")
                 Else
                     Cmd.Selected(New TField("C", "Pago_Numero", "Pago_Numero"))
                     Cmd.Selected(New TField("C", "Pago_Cuenta", "Pago_Cuenta"))
@@ -282,6 +286,8 @@ Public Class TDeposito
                     CmdCorrecionCheque.Selected(New TValue("1", "Pago_Numero"))
                     CmdCorrecionCheque.Selected(New TValue("1", "Pago_Cuenta"))
                     CmdCorrecionCheque.Selected(New TSum(New TField("A", "Ajuste_Total"), "Pago_Total"))
+                    CmdCorrecionCheque.GroupBy("B", "Codigo_Interfaz")
+                    CmdCorrecionCheque.GroupBy("B", "Banco_Nombre")
                 Else
                     CmdCorrecionCheque.Selected(New TField("A", "Ajuste_Numero", "Pago_Numero"))
                     CmdCorrecionCheque.Selected(New TField("A", "Ajuste_Cuenta", "Pago_Cuenta"))
@@ -308,12 +314,16 @@ Public Class TDeposito
                 CmdCheques.Selected(New TField("A", "Pago_Numero"))
                 CmdCheques.Selected(New TField("A", "Pago_Cuenta"))
                 CmdCheques.Selected(New TSum(New TField("A", "Pago_Total"), "Pago_Total"))
+                CmdCheques.GroupBy("A", "Codigo_Banco")
+                CmdCheques.GroupBy("A", "Banco_Nombre")
+                CmdCheques.GroupBy("A", "Pago_Numero")
+                CmdCheques.GroupBy("A", "Pago_Cuenta")
 
                 CmdCheques.From(New TFrom(CmdUnion, "A"))
 
                 If CmdCheques.Open() Then
-                    ' _Eof is overwritten by each detail query. After List it reflects the
-                    ' last query run, not the number of headers.
+                    ' _Eof is overwritten by each detail query. List sets it again from the
+                    ' header count once all headers are loaded.
                     _Eof = (CmdCheques.RowCount <= 0)
                     _MsgError = ""
 
@@ -551,12 +561,13 @@ Public Class TDeposito
 
     ''' <summary>
     ''' Writes the returned document numbers back to each collected header. A failed update is
-    ''' logged, the loop goes on, and the function still returns True. _MsgError then holds only
+    ''' logged, the loop goes on, and the function returns False. _MsgError then holds only
     ''' the last failure.
     ''' </summary>
     Public Function Actualizar_Referencia_SAP() As Boolean
         Try
             Dim Cmd As TUpdate = New TUpdate(_Transaccion.Conexion)
+            Dim Ok As Boolean = True
 
             For Each Enc As TRegSAPDeposito In _Cols
                 Cmd.Clear()
@@ -575,10 +586,11 @@ Public Class TDeposito
                 If Not Cmd.Execute() Then
                     Metodos.Save_Msg(Me, Cmd.MSG_Error, "List")
                     _MsgError = Cmd.MSG_Error
+                    Ok = False
                 End If
             Next
 
-            Return True
+            Return Ok
 
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
