@@ -144,6 +144,7 @@ Public Class TFacturas
                     If Not IsNothing(Reg.Detalle) Then _Cols.Add(Reg)
                 Next
 
+                _Eof = Query.RowCount <= 0
                 Return True
             Else
                 Save_Msg(Me, Query.MSG_Error, "List")
@@ -329,6 +330,7 @@ Public Class TFacturas
     Public Function Actualizar_Referencia_SAP() As Boolean
         Try
             Dim Wupd As New TUpdate(_Transaccion.Conexion)
+            Dim WOk As Boolean = True
             For Each Reg As TRegSAPFacturaEncabezado In _Cols
                 ' The same update object is reused for every header. Clear keeps the previous
                 ' header's conditions from piling up.
@@ -341,13 +343,14 @@ Public Class TFacturas
                 Wupd.Where(New TField("Caja_Id"), OperadoresFiltros.IGUAL, New TValue(Reg.Caja_Id))
                 Wupd.Where(New TField("Factura_Id"), OperadoresFiltros.IGUAL, New TValue(Reg.Factura_Id))
                 ' A failed update is logged and the loop goes on to the next header. The function
-                ' still returns True, so _MsgError holds only the last failure.
+                ' then returns False, and _MsgError holds only the last failure.
                 If Not Wupd.Execute Then
                     Save_Msg(Me, Wupd.MSG_Error, "List")
                     _MsgError = Wupd.MSG_Error
+                    WOk = False
                 End If
             Next
-            Return True
+            Return WOk
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
