@@ -182,7 +182,7 @@ Public Class TNotasCxC
             Query_Orden.Where(New TField("B", "Suc_id"), OperadoresFiltros.igual, New TValue(pEncabezado.Suc_Id))
             Query_Orden.Where(New TField("B", "Cadena_id"), OperadoresFiltros.igual, New TValue(pEncabezado.Cadena_id))
             Query_Orden.Where(New TField("B", "Asiento_id"), OperadoresFiltros.igual, New TValue(pEncabezado.Asiento_id))
-            Query_Orden.Where(New TField("A", "Documento"), OperadoresFiltros.igual, New TValue(pEncabezado.Documento))
+            Query_Orden.Where(New TField("B", "Documento"), OperadoresFiltros.igual, New TValue(pEncabezado.Documento))
 
             Query_Orden.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
             Query_Orden.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.igual, New TField("B", "FactTipoDoc_id"))
@@ -334,6 +334,7 @@ Public Class TNotasCxC
     Public Function Actualizar_Referencia_SAP() As Boolean
         Try
             Dim Update As New TUpdate(_Transaccion.Conexion)
+            Dim Exito As Boolean = True
             For Each encabezado As TRegSAPNotasCxC In _Cols
                 ' The same TUpdate is reused for every note, so it is cleared before each note's
                 ' table, value and conditions are set.
@@ -347,13 +348,14 @@ Public Class TNotasCxC
                 Update.Where(New TField("Asiento_Id"), OperadoresFiltros.igual, New TValue(encabezado.Asiento_id))
                 Update.Where(New TField("Documento"), OperadoresFiltros.igual, New TValue(encabezado.Documento))
                 ' A failed update is logged and the loop goes on. _MsgError keeps only the last
-                ' failure, and the method still returns True.
+                ' failure, and the method then returns False.
                 If Not Update.Execute Then
                     WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Update.MSG_Error, "List")
                     _MsgError = Update.MSG_Error
+                    Exito = False
                 End If
             Next
-            Return True
+            Return Exito
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
