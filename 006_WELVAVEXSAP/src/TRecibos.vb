@@ -240,7 +240,7 @@ Public Class TRecibos : Inherits TManagerTable
                             Return Nothing
                     End Select
                     'Llenar datos que son iguales para todas las formas
-                    regD.Cuenta = DameCuenta(pEncabezado, regD.TipoPago, Row("Tarjeta_Id"), Row("Autorizador_Id"))
+                    regD.Cuenta = DameCuenta(pEncabezado, regD.TipoPago, If(IsDBNull(Row("Tarjeta_Id")), 0, CInt(Row("Tarjeta_Id"))), If(IsDBNull(Row("Autorizador_Id")), 0, CInt(Row("Autorizador_Id"))))
                     regD.CentroCosto = Ccostos.centroCosto
                     regD.CentroCosto2 = Ccostos.centroCosto2
                     regD.CentroCosto3 = Ccostos.centroCosto3
@@ -392,6 +392,7 @@ Public Class TRecibos : Inherits TManagerTable
     Public Function Actualizar_Referencia_SAP() As Boolean
         Try
             Dim _u As New TUpdate(_Transaccion.Conexion)
+            Dim _ok As Boolean = True
             ' The same TUpdate is reused for every receipt. Clear must run first, or the values
             ' and conditions of the previous receipt would carry over.
             For Each Reg In _Cols
@@ -406,16 +407,17 @@ Public Class TRecibos : Inherits TManagerTable
                 _u.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Reg.Emp_id))
                 _u.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Reg.Suc_id))
                 _u.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(Reg.Caja_id))
-                _u.Where(New TField("Tipo_id"), OperadoresFiltros.Igual, New TValue(2))
+                _u.Where(New TField("Tipo_id"), OperadoresFiltros.Igual, New TValue(Reg.Tipo_id))
                 _u.Where(New TField("Recibo_id"), OperadoresFiltros.Igual, New TValue(Reg.Recibo_id))
 
                 ' A failed update is logged and the loop moves on to the next receipt.
                 If Not _u.Execute Then
                     Save_Msg(Me, _u.MSG_Error, "List")
                     _MsgError = _u.MSG_Error
+                    _ok = False
                 End If
             Next
-            Return True
+            Return _ok
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
