@@ -221,11 +221,11 @@ Public Class WCFCatalogoAux
     End Function
 
     ''' <summary>
-    ''' Only the connection, company id and currency id are passed to the business layer.
+    ''' The connection, company id, currency id and date are passed to the business layer.
     ''' </summary>
     Public Function Moneda_Cambio_ListKey(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pMoneda_Id As Integer, ByVal pFecha As Date) As TRegMonedaCambio Implements IWCFCatalogoAux.Moneda_Cambio_ListKey
         Dim blCat As New TCatalogo
-        Return blCat.Moneda_Cambio_ListKey(pConexion, pEmp_Id, pMoneda_Id)
+        Return blCat.Moneda_Cambio_ListKey(pConexion, pEmp_Id, pMoneda_Id, pFecha)
     End Function
 
     Public Function Moneda_Cambio_List(ByVal pConexion As String, ByVal pParam As ParamFilter) As List(Of TRegMonedaCambio) Implements IWCFCatalogoAux.Moneda_Cambio_List
