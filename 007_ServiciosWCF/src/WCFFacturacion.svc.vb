@@ -392,7 +392,7 @@ Public Class WCFFacturacion
         Return New WELVAVEX.ControlBussness.TFacturacion().PV_Barra_Opcion_List(pConexion, pParam)
     End Function
     Public Function PV_Barra_Opcion_ListaDependencia(pConexion As String, pNombre As String) As DataSet Implements IWCFFacturacion.PV_Barra_Opcion_ListaDependencia
-        Return New WELVAVEX.ControlBussness.TFacturacion().PV_Preventa_Barra_Opcion_ListaDependencia(pConexion, pNombre)
+        Return New WELVAVEX.ControlBussness.TFacturacion().PV_Barra_Opcion_ListaDependencia(pConexion, pNombre)
     End Function
     Public Function PV_Barra_Opcion_OrdenarDependencia(pConexion As String, pPadre As String, pNombre As String, pAccion As String) As String Implements IWCFFacturacion.PV_Barra_Opcion_OrdenarDependencia
         Return New WELVAVEX.ControlBussness.TFacturacion().PV_Barra_Opcion_OrdenarDependencia(pConexion, pPadre, pNombre, pAccion)
