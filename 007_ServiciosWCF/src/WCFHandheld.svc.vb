@@ -309,7 +309,7 @@ Public Class WCFHandheld
 
 
         Catch ex As Exception
-            vRetorno = ""
+            vRetorno = ex.Message
         End Try
         Return vRetorno
 
@@ -355,7 +355,7 @@ Public Class WCFHandheld
 
 
         Catch ex As Exception
-            vRetorno = ""
+            vRetorno = ex.Message
         End Try
         Return vRetorno
 
