@@ -164,10 +164,9 @@ Partial Public Class TSugerido
     ''' <param name="Param"></param>
     ''' <returns></returns>
     Public Function TieneSugeridoMonitorDetalleSinReferencia(ByVal Param As ParamFilter) As Boolean
-        ' The return value of the listing is not checked. The answer rests only on _Eof, and the
-        ' matching rows stay loaded in _Data.
-        ListarSugeridosMonitoreoDetalle(Param, True)
-        Return Not _Eof
+        ' If the listing fails the answer is False with _MsgError set. Otherwise it rests on _Eof,
+        ' and the matching rows stay loaded in _Data.
+        Return ListarSugeridosMonitoreoDetalle(Param, True) AndAlso Not _Eof
     End Function
 
     ''' <summary>
