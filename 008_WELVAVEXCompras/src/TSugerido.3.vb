@@ -144,6 +144,9 @@ Partial Public Class TSugerido
                     Me._Eof = IIf(vQryCat.RowCount <= 0, True, False)
                     vQryCat.Data.TableName = "Categorias"
                     Me._Data.Tables.Add(vQryCat.Data)
+                Else
+                    Me._MsgError = vQryCat.MSG_Error
+                    Return False
                 End If
 
                 Dim vQryCasa As New AccesoDatos.TQuery(Me._Transaccion.Conexion)
@@ -269,9 +272,12 @@ Partial Public Class TSugerido
 
 
                 Next
+            Else
+                Me._MsgError = Qry.MSG_Error
+                Return False
             End If
-            ' The state becomes "EN" and is saved even when some sends failed or the detail query
-            ' did not open. Only an exception skips it.
+            ' The state becomes "EN" and is saved even when some sends failed. Only an exception
+            ' or a detail query that did not open skips it.
             Me._Cols.Estado = "EN"
             Me.ModificarEstado()
 
