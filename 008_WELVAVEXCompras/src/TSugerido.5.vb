@@ -82,7 +82,7 @@ Partial Public Class TSugerido
       ' matching against the DataTable.
       vSqlText.Append("Alter Table " & vNameTableTemp & " add Emp_Id smallint ")
       vSqlText.Append("Alter Table " & vNameTableTemp & " add Prov_Id Int ")
-      vSqlText.Append("Alter Table " & vNameTableTemp & " add Articulo_Id Varchar(13) ")
+      vSqlText.Append("Alter Table " & vNameTableTemp & " add Articulo_Id Varchar(50) ")
       vSqlText.Append("Alter Table " & vNameTableTemp & " add Prov_Costo Money ")
       vSqlText.Append("Alter Table " & vNameTableTemp & " add MsgError Varchar(250) ")
 
@@ -302,7 +302,7 @@ Partial Public Class TSugerido
             vStr.Append("Suc_Id Smallint,")
             vStr.Append("Bodega_Id Smallint,")
             vStr.Append("Prov_Id Int,")
-            vStr.Append("Articulo_Id Varchar(13),")
+            vStr.Append("Articulo_Id Varchar(50),")
             vStr.Append("Cantidad Varchar(25),")
             vStr.Append("MsgError Varchar(250),")
             vStr.Append(")")
