@@ -213,6 +213,7 @@ Partial Public Class TSugerido
             qSelectPadre.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             qSelectPadre.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             qSelectPadre.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            qSelectPadre.Where(New TField("A", "Linea"), OperadoresFiltros.Igual, New TField("B", "Linea_Id"))
             qSelectPadre.Where(New TField("B", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_SugeridoId))
             qSelectPadre.OrdenBy("B", "Linea_Id", TipoOrden.Ascendente)
             ' If the query does not open, this step is skipped without raising an error and the
@@ -232,7 +233,7 @@ Partial Public Class TSugerido
                             ' The amount is concatenated into the SQL text. InvariantCulture keeps
                             ' the decimal point, so 12.5 is written as "12.5", never "12,5",
                             ' whatever the thread culture.
-                            .SetValue("Existencia_CEDI", New TField("SD.Existencia_CEDI + " & ExistenciaCedi.ToString(Globalization.CultureInfo.InvariantCulture)))
+                            .SetValue("Existencia_CEDI", New TField("COALESCE(SD.Existencia_CEDI, 0) + " & ExistenciaCedi.ToString(Globalization.CultureInfo.InvariantCulture)))
                             .From(New TFrom("Sugerido_Detalle", "SD", True))
                             .Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
                             ' Filtering by both Articulo_Id and Linea_Id adds the amount to this
