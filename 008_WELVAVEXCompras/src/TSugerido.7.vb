@@ -19,7 +19,7 @@ Partial Public Class TSugerido
 
       Try
 
-         If pRow("Articulo_Codigo_Padre") <> "" Then
+         If pRow("Articulo_Codigo_Padre").ToString <> "" Then
 
             _Sql.Selected(New TField("A", "Articulo_Factor_Unitario"))
             CType(_Sql, TStandarQuery).From(New TFrom("Articulo", "A", True))
@@ -41,7 +41,7 @@ Partial Public Class TSugerido
             End If
          End If
 
-         If pRow("Articulo_Codigo_Hijo") <> "" Then
+         If pRow("Articulo_Codigo_Hijo").ToString <> "" Then
             ' The query object is reused from the parent branch, so it must be cleared first.
             _Sql.Clear()
             _Sql.Selected(New TField("A", "Articulo_Factor_Unitario"))
@@ -66,8 +66,9 @@ Partial Public Class TSugerido
 
          Return _ExistxCantidad
       Catch ex As Exception
-         ' Any error returns 0, so a failed lookup looks the same as having no stock.
-         Return 0
+         ' Any error is recorded and passed on to the caller, so it is not read as having no stock.
+         _MsgError = ex.Message
+         Throw
       End Try
    End Function
 
