@@ -154,17 +154,17 @@ Partial Public Class TSugerido
                                     Next
                                 Else
                                     Tag = R1("Etiquetas")
-                                    Select Case Tag
+                                    Select Case Tag.ToUpper
                                         Case "[OBSERVACION]"
                                             Html2 = Html2.Replace(Tag, pObservacion)
                                         Case "[SUBTOTAL]"
-                                            Html2 = Html2.Replace(Tag, _CBTotal)
+                                            Html2 = Html2.Replace(Tag, Format(_CBTotal, "###,##0.00"))
                                         Case "[DESCTOTAL]"
-                                            Html2 = Html2.Replace(Tag, _DescTotal)
+                                            Html2 = Html2.Replace(Tag, Format(_DescTotal, "###,##0.00"))
                                         Case "[PRONTOPAGOTOTAL]"
-                                            Html2 = Html2.Replace(Tag, _PPTotal)
+                                            Html2 = Html2.Replace(Tag, Format(_PPTotal, "###,##0.00"))
                                         Case "[TOTAL]"
-                                            Html2 = Html2.Replace(Tag, _CNTotal)
+                                            Html2 = Html2.Replace(Tag, Format(_CNTotal, "###,##0.00"))
                                     End Select
                                 End If
 
