@@ -33,8 +33,7 @@ Partial Public Class TSugerido
     'Artículos: Rotacion, Categoria, SubCategoria ,Tipo de Proveedores
     Private Sub ObtenerParametros()
         ' Every field is reset first, so a missing element keeps its zero, empty or False default.
-        ' If any step throws, parsing stops silently: fields read before the error keep their
-        ' values and the rest keep these defaults.
+        ' If any step throws, parsing stops and the error is passed on to the caller.
         Try
             _Emp_Id = 0
             _CC_Id = 0
@@ -52,6 +51,9 @@ Partial Public Class TSugerido
             _CompraConsignacion = False
             _RedondeoDUM14 = False
             Dim L_Xml As New XmlDocument
+            ' A header saved with no parameters (the spreadsheet load stores whatever Col holds,
+            ' "" by default) has nothing to parse and keeps these defaults.
+            If _Cols.Parametros = "" Then Exit Sub
             L_Xml.LoadXml(_Cols.Parametros)
             ' This walks the children of the document's second top-level node, so one node, such
             ' as an XML declaration, must come before the settings element.
@@ -137,7 +139,7 @@ Partial Public Class TSugerido
             Next
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
