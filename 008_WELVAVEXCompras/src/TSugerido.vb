@@ -120,15 +120,16 @@ Partial Public Class TSugerido
             qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Usuario_Crea"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario_Crea))
 
             If qry.Open Then
-                If qry.RowCount > 0 Then
+                If qry.RowCount > 0 AndAlso Not IsDBNull(qry.Data.Rows(0).Item("Id")) Then
                     ' On success the new id is returned through the error message as
                     ' "ID:<number>", for example "ID:482". Callers must parse it from there rather
                     ' than treat it as an error.
                     _MsgError = "ID:" & qry.Data.Rows(0).Item("Id")
                     Return True
                 Else
-                    ' The procedure ran but no header matched the filter, so this reports failure
-                    ' without setting a message.
+                    ' The procedure ran but no header matched the filter. The message tells the
+                    ' caller, which receives MSG_Error and reads an empty one as success.
+                    _MsgError = "No se generó el sugerido"
                     Return False
                 End If
             Else
@@ -244,6 +245,7 @@ Partial Public Class TSugerido
                 nEgo.Col = neg
                 If Not nEgo.Insert() Then
                     _MsgError = nEgo.MSG_Error
+                    _Transaccion.RollBack()
                     Return False
                 End If
             Next
@@ -255,6 +257,7 @@ Partial Public Class TSugerido
 
             If Not sp.Execute Then
                 _MsgError = sp.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
             _Transaccion.Commit()
