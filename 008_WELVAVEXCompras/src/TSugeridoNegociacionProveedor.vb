@@ -90,8 +90,7 @@ Public Class TSugeridoNegociacionProveedor
         End Try
     End Function
     ''' <summary>
-    ''' Prov_ID is not in the filter, so this deletes the terms of every supplier on the suggestion,
-    ''' not just the one in Col.
+    ''' Deletes only the terms of the supplier in Col, filtered by Emp_ID, Sugerido_ID and Prov_ID.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Try
@@ -99,9 +98,10 @@ Public Class TSugeridoNegociacionProveedor
             Dim SqlDelete As TDelete = New TDelete(Me._Transaccion.Conexion)
             SqlDelete.Table = "Sugerido_Negociacion_Proveedor"
 
-            ' Both filters must stay, or the delete reaches other suggestions or companies.
+            ' All three filters must stay, or the delete reaches other suppliers, suggestions or companies.
             SqlDelete.Where(New TField("Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
             SqlDelete.Where(New TField("Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
+            SqlDelete.Where(New TField("Prov_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Prov_id))
 
 
             If (Not SqlDelete.Execute()) Then
@@ -121,8 +121,7 @@ Public Class TSugeridoNegociacionProveedor
 
 
     ''' <summary>
-    ''' Loads only the first matching row into Col. Because the filter leaves out Prov_ID, a
-    ''' suggestion with several suppliers yields whichever row comes back first.
+    ''' Loads only the first matching row into Col, filtered by Emp_ID, Sugerido_ID and Prov_ID.
     ''' </summary>
     Public Overrides Function ListKey() As Boolean
         Try
@@ -141,6 +140,7 @@ Public Class TSugeridoNegociacionProveedor
 
             SqlSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
             SqlSelect.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
+            SqlSelect.Where(New TField("A", "Prov_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Prov_id))
 
             If (Not SqlSelect.Open()) Then
                 Me._MsgError = SqlSelect.MSG_Error
