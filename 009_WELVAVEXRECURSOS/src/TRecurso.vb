@@ -117,6 +117,8 @@ Public Class TRecurso
             Sentencia.SetValue("Uso_id_Actual", New TValue(_Cols.Uso_id_Actual))
             Sentencia.SetValue("Recurso_Fec_Ultimo_Uso", New TValue(_Cols.Fec_Ultimo_Uso))
             Sentencia.SetValue("Fec_Ultima_Actualizacion", New TValue(_Cols.Ultima_Actualizacion))
+            Sentencia.Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Sentencia.Where(New TField("Recurso_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Recurso_id))
 
             If Sentencia.Execute Then
                 Return True
@@ -136,6 +138,8 @@ Public Class TRecurso
         Try
             Dim Sentencia As New TDelete(_Transaccion.Conexion)
             Sentencia.Table = "Recurso"
+            Sentencia.Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Sentencia.Where(New TField("Recurso_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Recurso_id))
 
             If Sentencia.Execute Then
                 Return True
@@ -996,7 +1000,7 @@ Public Class TRecurso
             lSQL.Selected(New TField("Usuario_Email"))
             lSQL.From(New TFrom("Seg_Usuario"))
             lSQL.Where(New TField("Usuario_Id"), OperadoresFiltros.IGUAL,
-                       New TField(Me._Cols.Usuario_id_Administrador))
+                       New TValue(Me._Cols.Usuario_id_Administrador))
 
             If lSQL.Open Then
                 If lSQL.RowCount > 0 Then
