@@ -430,7 +430,7 @@ Public Class TRecursoBitacora
                 Else
                     _Eof = True
                     _MsgError = "No hay datos"
-                    _Cols.Initialize()
+                    _Cols_Detalle.Initialize()
                     Return False
                 End If
             Else
@@ -564,8 +564,8 @@ Public Class TRecursoBitacora
                 Return Qy.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' If the query cannot be opened, this also returns 1 and records no error message.
-            Return 1
+            ' If the query cannot be opened, its error is raised so that the caller records it.
+            Throw New Exception(Qy.MSG_Error)
         End If
     End Function
 #End Region
