@@ -176,7 +176,7 @@ Public Class TRecursoNivel1
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 mySql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                mySql.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Distinto, New TValue(Param.Nombre))
+                mySql.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
 
             ' This returns True even when no rows match, so callers check _Eof. Only id and name
@@ -271,7 +271,7 @@ Public Class TRecursoNivel1
                 Return mySql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(mySql.MSG_Error)
         End If
 
     End Function
