@@ -30,9 +30,10 @@ Public Class TRecursoNivel2
 
             _miUpdate.Into("Emp_id", New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
             _miUpdate.Into("Nivel1_id", New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
-            ' The number comes from GetNext_Identity, not from _Cols.Nivel2_id, and it is not
-            ' copied back into _Cols, so after Insert Col does not show the assigned number.
-            _miUpdate.Into("Nivel2_id", New WELVAVEX.AccesoDatos.TValue(GetNext_Identity()))
+            ' The number comes from GetNext_Identity and is stored in _Cols.Nivel2_id, so after
+            ' Insert Col shows the assigned number.
+            _Cols.Nivel2_id = GetNext_Identity()
+            _miUpdate.Into("Nivel2_id", New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
             _miUpdate.Into("Nivel2_Nombre", New WELVAVEX.AccesoDatos.TValue(_Cols.Nombre))
             _miUpdate.Into("Nivel2_Email", New WELVAVEX.AccesoDatos.TValue(_Cols.Email))
             _miUpdate.Into("Nivel2_Notificar", New WELVAVEX.AccesoDatos.TValue(_Cols.Notificar))
@@ -300,8 +301,8 @@ Public Class TRecursoNivel2
                 Return _MiConsulta.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1 rather than an error.
-            Return 1
+            ' A failed query raises an error instead of yielding a number.
+            Throw New Exception(_MiConsulta.MSG_Error)
         End If
     End Function
 
