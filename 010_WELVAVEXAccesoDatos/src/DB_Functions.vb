@@ -656,17 +656,20 @@ Public Module Rutinas
     Public Function CrearObjetoConexion() As Acceso_Generico
         Dim _Nombre_Conexion As String
         Dim _Key_Registry As RegistryKey
-        _Key_Registry = Microsoft.Win32.Registry.LocalMachine
-        _Key_Registry = _Key_Registry.OpenSubKey("Software")
-        _Key_Registry = _Key_Registry.OpenSubKey("CyvoDor")
-        _Key_Registry = _Key_Registry.OpenSubKey("Sincronizador")
+        Using _Key_Software As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software")
+            Using _Key_CyvoDor As RegistryKey = _Key_Software.OpenSubKey("CyvoDor")
+                _Key_Registry = _Key_CyvoDor.OpenSubKey("Sincronizador")
+            End Using
+        End Using
 
-        _Nombre_Conexion = _Key_Registry.GetValue("Conexion")
-        If _Key_Registry.GetValue("Tipo").ToString.ToUpper = TipoBaseDatos.MSSQL.ToString.ToUpper Then
-            CrearObjetoConexion = New Acceso_MSSQLServer(_Nombre_Conexion, TipoBaseDatos.MSSQL)
-        Else
-            CrearObjetoConexion = New Acceso_ORACLE(_Nombre_Conexion, TipoBaseDatos.ORACLE)
-        End If
+        Using _Key_Registry
+            _Nombre_Conexion = _Key_Registry.GetValue("Conexion")
+            If _Key_Registry.GetValue("Tipo").ToString.ToUpper = TipoBaseDatos.MSSQL.ToString.ToUpper Then
+                CrearObjetoConexion = New Acceso_MSSQLServer(_Nombre_Conexion, TipoBaseDatos.MSSQL)
+            Else
+                CrearObjetoConexion = New Acceso_ORACLE(_Nombre_Conexion, TipoBaseDatos.ORACLE)
+            End If
+        End Using
     End Function
 
     ''' <summary>
