@@ -214,9 +214,9 @@ Public Class TWhere
 
             ElseIf _Comparacion = OperadoresFiltros.Parecido Then
                 If BD = TipoBaseDatos.ORACLE Then
-                    a = " AND   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like UPPER('%'" & _Valor3.SQL & "'%')"
+                    a = " AND   UPPER(" & _Valor1.Fx(BD).ToString & ")  Like UPPER('%' || (" & _Valor3.SQL & ") || '%')"
                 Else
-                    a = " AND   " & _Valor1.Fx(BD).ToString & "  Like '%'" & _Valor3.SQL & "'%'"
+                    a = " AND   " & _Valor1.Fx(BD).ToString & "  Like '%' + (" & _Valor3.SQL & ") + '%'"
                 End If
 
             ElseIf _Comparacion = OperadoresFiltros.En Then
@@ -325,7 +325,7 @@ Public Class TWhereOR3
         If _EsPrimerWhere Then
             Return _Valor1.Value(BD).Replace(" AND", " (") & _Valor2.Value(BD) & ")"
         Else
-            Return _Valor1.Value(BD).Replace(" AND", " OR") & If(IsNothing(_Valor2), "", " (" & _Valor2.Value(BD) & ")")
+            Return _Valor1.Value(BD).Replace(" AND", " OR (") & If(IsNothing(_Valor2), "", _Valor2.Value(BD)) & ")"
         End If
 
     End Function
