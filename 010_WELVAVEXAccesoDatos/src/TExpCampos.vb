@@ -66,8 +66,10 @@ Public Class TValue
                 If IsNumeric(_Value) Then
                     _Value = _Value.ToString.Replace(",", "")
                 End If
-                _Value = _Value.ToString.Replace("'", "")
-                Return "'" + _Value.ToString.Trim + "'"
+                Dim vTexto As String = _Value.ToString.Trim
+                ' A value that callers give already between quotes, such as "'AP'", is written as it stands between them.
+                If vTexto.Length > 1 AndAlso vTexto.StartsWith("'") AndAlso vTexto.EndsWith("'") Then vTexto = vTexto.Substring(1, vTexto.Length - 2)
+                Return "'" + vTexto.Replace("'", "''") + "'"
             End If
         Else
             If _Value.GetType Is Type.GetType("System.DateTime") Then
@@ -107,8 +109,10 @@ Public Class TValue
                 If IsNumeric(_Value) Then
                     _Value = _Value.ToString.Replace(",", "")
                 End If
-                _Value = _Value.ToString.Replace("'", "")
-                Return "'" + _Value.ToString.Trim + "'"
+                Dim vTexto As String = _Value.ToString.Trim
+                ' A value that callers give already between quotes, such as "'AP'", is written as it stands between them.
+                If vTexto.Length > 1 AndAlso vTexto.StartsWith("'") AndAlso vTexto.EndsWith("'") Then vTexto = vTexto.Substring(1, vTexto.Length - 2)
+                Return "'" + vTexto.Replace("'", "''") + "'"
             End If
         Else
             If _Value.GetType Is Type.GetType("System.DateTime") Then

@@ -35,7 +35,7 @@ Public Class QueryTests
         i.Into("Rol_Nombre", New TValue("O'Brien"))
         i.Into("Rol_Fec_Creacion", New TValue(New Date(2026, 1, 2, 13, 4, 5)))
         i.Genere_Query()
-        Assert.Equal("Insert into Seg_Rol ( Rol_Id, Rol_Nombre, Rol_Fec_Creacion ) Values ( 7,'OBrien','20260102 13:04:05' )", Plano(i.SQL))
+        Assert.Equal("Insert into Seg_Rol ( Rol_Id, Rol_Nombre, Rol_Fec_Creacion ) Values ( 7,'O''Brien','20260102 13:04:05' )", Plano(i.SQL))
 
         Dim u As New TUpdate(_Conexion)
         u.Table = "Seg_Rol"

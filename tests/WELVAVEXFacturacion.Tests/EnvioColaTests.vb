@@ -66,7 +66,6 @@ Public Class EnvioColaTests
         vEnvio.ProcesaColaWhatsApp(10, 1, "http://127.0.0.1")
 
         Assert.Equal(1, CInt(Escalar("Select Cola_Intento From PV_Cola_Envio_Correo Where Emp_Id = @p0", vEmpresa)))
-        ' The query builder drops the quotes around the field name when it writes the text.
-        Assert.Equal("Error: Parametrice el campo Wolkvox Server, en la Interfaz WhatsApp.", Escalar("Select Cola_MSG_Error From PV_Cola_Envio_Correo Where Emp_Id = @p0", vEmpresa))
+        Assert.Equal("Error: Parametrice el campo 'Wolkvox Server', en la Interfaz WhatsApp.", Escalar("Select Cola_MSG_Error From PV_Cola_Envio_Correo Where Emp_Id = @p0", vEmpresa))
     End Sub
 End Class
