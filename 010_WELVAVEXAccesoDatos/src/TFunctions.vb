@@ -130,6 +130,7 @@ Public Class TCase
         Dim ls_when As String
         ls_when = ""
         For Each obj As TWhen In _Lista
+            If ls_when <> "" AndAlso BD <> TipoBaseDatos.MSSQL Then ls_when += ","
             ls_when += obj.Fx(BD) + CStr(Chr(13))
         Next
 
