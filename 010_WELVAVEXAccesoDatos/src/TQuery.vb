@@ -201,6 +201,7 @@ Public Class TQuery : Inherits TStandarQuery
                     _Sql = _Sql & " , " & vGrupo.Fx(_BD)
                 End If
             Next
+            _Sql = _Sql & vbCr & Genere_Having()
         End If
         If _Ordenes.Count > 0 Then
             vPrimeraVez = True
@@ -301,6 +302,11 @@ Public Class TStandarQuery : Inherits TSql
         _WhereAND.Clear()
         _WhereOR.Clear()
         _WhereOR2.Clear()
+        _WhereOR3.Clear()
+        _WhereOR4.Clear()
+        _WhereOR5.Clear()
+        _WhereOR6.Clear()
+        _Exists.Clear()
         _Groupby.Clear()
         _Having.Clear()
         _MsgError = ""
@@ -521,7 +527,7 @@ Public Class TStandarQuery : Inherits TSql
             For Each vDatas In _WhereOR3
                 If vPrimeraVez Then
                     If Not vTieneAND Then
-                        vRet = vRet & vDatas.Value(vBD).Replace(" OR (", " WHERE (") & vbCr
+                        vRet = vRet.Replace(" AND (", " WHERE (") & vDatas.Value(vBD) & vbCr
                     Else
                         vRet = vRet & vDatas.Value(vBD) & vbCr
                     End If
@@ -548,7 +554,7 @@ Public Class TStandarQuery : Inherits TSql
             For Each vDatas In _WhereOR4
                 If vPrimeraVez Then
                     If Not vTieneAND Then
-                        vRet = vRet & vDatas.Value(vBD).Replace(" OR (", " WHERE (") & vbCr
+                        vRet = vRet.Replace(" AND (", " WHERE (") & vDatas.Value(vBD) & vbCr
                     Else
                         vRet = vRet & vDatas.Value(vBD) & vbCr
                     End If
