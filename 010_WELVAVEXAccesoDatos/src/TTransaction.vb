@@ -141,15 +141,23 @@ Public Class TTransaction
         Dim _key As RegistryKey = Registry.LocalMachine
 
         ' OpenSubKey returns Nothing for an absent key, so any missing level throws
-        ' NullReferenceException on the next line.
+        ' NullReferenceException on its next use.
         _key = _key.OpenSubKey("Software")
-        _key = _key.OpenSubKey("CyvoDor")
-        _key = _key.OpenSubKey("Config")
-        _key = _key.OpenSubKey(pSystem)
+        Dim _parent As RegistryKey = _key
+        _key = _parent.OpenSubKey("CyvoDor")
+        _parent.Close()
+        _parent = _key
+        _key = _parent.OpenSubKey("Config")
+        _parent.Close()
+        _parent = _key
+        _key = _parent.OpenSubKey(pSystem)
+        _parent.Close()
 
         Me._ConexionStr = CStr(_key.GetValue("Conexion"))
+        Dim _tipo As Object = _key.GetValue("Tipo")
+        _key.Close()
         ' Tipo is compared case-insensitively with "MSSQL"; any other text selects Oracle.
-        If _key.GetValue("Tipo").ToString.ToUpper = TipoBaseDatos.MSSQL.ToString.ToUpper Then
+        If _tipo.ToString.ToUpper = TipoBaseDatos.MSSQL.ToString.ToUpper Then
             Me._TypeBD = TipoBaseDatos.MSSQL
             Me._Conexion = New Acceso_MSSQLServer(_ConexionStr, _TypeBD)
         Else
