@@ -149,6 +149,7 @@ Public Class TProveedor_Ftp
 
             ' Any other TipoFiltro adds no condition, so every row is returned.
             If Param.TipoFiltro = TParam.ClaveId Then
+                Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 Q.Where(New TField("A", "Ftp_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.CampoNombre Then
                 Q.Where(New TField("A", "Ftp_Nombre"), OperadoresFiltros.Tipo_LIKE, New TConjunto(Param.Nombre))
