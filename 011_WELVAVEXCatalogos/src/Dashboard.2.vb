@@ -57,12 +57,14 @@ Public Class TSegEmpresaXRolDash
         Try
             Dim lista As New List(Of TRegSegEmpresaXRolDash)
             Dim _Query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-            ' The role match and the module filter are attached to the join, not to the outer
-            ' query. Only A columns are selected, so one A row matched by several B rows would
+            ' The role match and the module filter are attached to the join, and the module
+            ' filter is repeated on the outer query so rows without a matching B row are
+            ' excluded. Only A columns are selected, so one A row matched by several B rows would
             ' repeat; Distinct below collapses those repeats.
             Dim ejoin As New TJoin(TTipoJoin.join_left, "seg_menu_X_rol", "B", True)
             ejoin.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Iguales, New TField("B", "Rol_Id"))
             ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
+            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
             ' Distinct compares all three selected columns, so the same role and company with
             ' two different dates still yields two records.
             _Query.Distinct = True
@@ -304,11 +306,14 @@ Public Class TSegHorarioXUsuarioDash
         Try
             Dim lista As New List(Of TRegSegHorarioXUsuarioDash)
             Dim _Query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-            ' The user match and the module filter sit on the left join. Distinct over
-            ' UsuarioId and HorarioId merges the rows repeated by several matching B rows.
+            ' The user match and the module filter sit on the left join, and the module filter
+            ' is repeated on the outer query so links without a matching B row are excluded.
+            ' Distinct over UsuarioId and HorarioId merges the rows repeated by several
+            ' matching B rows.
             Dim ejoin As New TJoin(TTipoJoin.join_left, "seg_menu_X_usuario", "B", True)
             ejoin.Where(New TField("A", "usuario_id"), OperadoresFiltros.Iguales, New TField("B", "usuario_id"))
             ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
+            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
             _Query.Distinct = True
             _Query.Selected(New TField("A", "Usuario_Id", "UsuarioId"))
             _Query.Selected(New TField("A", "Horario_Id", "HorarioId"))
