@@ -30,8 +30,8 @@ Public Class TAXSBitacoraPrecio
 
 
     ''' <summary>
-    ''' The header is written before the detail. Detail rows take their Bitacora_Id from
-    ''' _Cols.BitacoraId, so that value must already hold the entry's id. Returns False with
+    ''' The header is written before the detail and sets _Cols.BitacoraId to the new entry's id,
+    ''' which the detail rows take as their Bitacora_Id. Returns False with
     ''' _MsgError set on the first failure.
     ''' </summary>
     Public Overrides Function Insert() As Boolean
@@ -334,8 +334,11 @@ Public Class TAXSBitacoraPrecio
     Private Function Insertar_Encabezado() As Boolean
         Try
             Dim SQL As New TInsert(_Transaccion.Conexion)
+            ' Ids are numbered per company, so the new id is computed and written with the row.
+            _Cols.BitacoraId = GetNext_Identity()
             SQL.Table = "AXS_Bitacora_Precio_Encabezado"
             SQL.Into("Emp_Id", New TValue(_Cols.Emp_Id))
+            SQL.Into("Bitacora_Id", New TValue(_Cols.BitacoraId))
             SQL.Into("Usuario_Id", New TValue(_Cols.Usuario_Id))
             ' The entry time comes from the database server's clock, not the client's.
             SQL.Into("Bitacora_Fecha", New TField("Getdate()"))
@@ -347,12 +350,6 @@ Public Class TAXSBitacoraPrecio
             SQL.Into("Bitacora_Usuario_Reversion", New TValue(_Cols.Usuario_Reversion))
 
             If SQL.Execute Then
-                Dim SQLGetConSecutivo As New TQuery(_Transaccion.Conexion)
-                SQLGetConSecutivo.Selected(New TField("@@identity"))
-
-                If SQLGetConSecutivo.Open Then
-                End If
-
                 Return True
             Else
                 Throw New Exception(SQL.MSG_Error)
@@ -377,6 +374,7 @@ Public Class TAXSBitacoraPrecio
             For Each _Detalle As TRegAxSBitacoraPrecioDetalle In _Cols.Detalle
                 SQL.Table = ("AXS_Bitacora_Precio_Detalle")
                 SQL.Into("Bitacora_Id", New TValue(_Cols.BitacoraId))
+                SQL.Into("Emp_Id", New TValue(_Cols.Emp_Id))
                 SQL.Into("Detalle_Id", New TValue(Consecutivo))
                 SQL.Into("Suc_Id", New TValue(_Detalle.SucId))
                 SQL.Into("Articulo_Id", New TValue(_Detalle.ArticuloId))
@@ -455,6 +453,7 @@ Public Class TAXSBitacoraPrecio
             Dim SQLDetalle As New TInsert(_Transaccion.Conexion)
             SQLDetalle.Table = "AXS_Bitacora_Precio_Detalle"
             SQLDetalle.Into("Bitacora_Id", New TValue(_Cols.BitacoraId))
+            SQLDetalle.Into("Emp_Id", New TValue(_Cols.Emp_Id))
             SQLDetalle.Into("Detalle_Id", New TField("TMP", "Detalle_Id"))
             SQLDetalle.Into("Suc_Id", New TField("TMP", "Suc_Id"))
             SQLDetalle.Into("Articulo_Id", New TField("TMP", "Articulo_Id"))
@@ -560,6 +559,12 @@ Public Class TAXSBitacoraPrecio
     End Function
 
     Protected Overrides Function GetNext_Identity() As Long
-        Return 1
+        Dim SQL As New TQuery(_Transaccion.Conexion)
+        SQL.Selected(New TMax(New TField("A", "Bitacora_Id"), "Maximo"))
+        SQL.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
+        SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        If Not SQL.Open Then Throw New Exception(SQL.MSG_Error)
+        If IsDBNull(SQL.Data.Rows(0).Item("Maximo")) Then Return 1
+        Return SQL.Data.Rows(0).Item("Maximo") + 1
     End Function
 End Class
