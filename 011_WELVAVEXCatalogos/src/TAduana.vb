@@ -272,7 +272,7 @@ Public Class TAduana : Inherits TManagerTable
                 Return _Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Q.MSG_Error)
         End If
     End Function
 End Class
