@@ -30,14 +30,14 @@ Public Class TAnalisisCajasOnLine
                 Case TTipoAnalisisCajas.CajasOfflinePOSAbierto
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("OPEN"))
-                    ' This count uses a fixed 3-minute threshold, not the value from
-                    ' ObtenerTiempoDesconexionCajas that the list uses. DateDiff(mi, ...) counts
+                    ' This count uses the value from ObtenerTiempoDesconexionCajas, the same
+                    ' threshold that the list uses. DateDiff(mi, ...) counts
                     ' minute boundaries crossed between the last heartbeat and the analysis run.
-                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.Mayor, New TValue(3))
+                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.Mayor, New TValue(ObtenerTiempoDesconexionCajas()))
                 Case TTipoAnalisisCajas.CajasOfflineZCortePendiente
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("OPEN"))
-                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorIgual, New TValue(3))
+                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorIgual, New TValue(ObtenerTiempoDesconexionCajas()))
                 Case TTipoAnalisisCajas.CajasOfflineZCorteListo
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("CLOSE"))
@@ -61,7 +61,7 @@ Public Class TAnalisisCajasOnLine
     Public Function ObtenerAnalisisCajasOnLine(pEmpresaId As Integer, pTipoAnalisis As TTipoAnalisisCajas, pUsuario_Id As Integer) As List(Of TRegAnalisisCajasOnLine)
         Dim respuestas As New List(Of TRegAnalisisCajasOnLine)
         Try
-            Dim lo_JoinSuc As New TJoin(TTipoJoin.LeftJoin, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim lo_JoinSuc As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
             Dim lo_JoinB As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B", True)
             ' The branch is matched on both company and branch id. Cadena and Tipo_Sucursal hang
             ' off B, so their columns come back null when the branch is missing.
@@ -69,8 +69,8 @@ Public Class TAnalisisCajasOnLine
             lo_JoinB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
             lo_JoinSuc.Where(New TField("X", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
             lo_JoinSuc.Where(New TField("X", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
-            ' The user filter sits in the ON clause of a left join, so it does not remove
-            ' registers from the result.
+            ' The user filter sits in the ON clause of an inner join, so only registers of
+            ' branches the user may access are returned.
             lo_JoinSuc.Where(New TField("X", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             Dim lo_JoinC As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
             lo_JoinC.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -189,12 +189,13 @@ Public Class TAnalisisCajasOnLine
             lo_Query.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Ws_Timeout_Desconexion"))
             If lo_Query.Open Then
                 If lo_Query.RowCount > 0 Then
-                    If Long.TryParse(lo_Query.Data.Rows(0)("Parametro_Valor").ToString(), liTiempoDesconexion) Then
+                    Dim liValor As Long
+                    If Long.TryParse(lo_Query.Data.Rows(0)("Parametro_Valor").ToString(), liValor) Then
                         ' Parametro_Valor is in milliseconds and is cut down to whole minutes,
                         ' e.g. 180000 gives 3 and 150000 (2.5 minutes) gives 2. If the value does
-                        ' not parse, TryParse leaves 0 here, so the threshold becomes 0 minutes
-                        ' rather than 3.
-                        liTiempoDesconexion = CLng(Math.Truncate(TimeSpan.FromMilliseconds(liTiempoDesconexion).TotalMinutes))
+                        ' not parse, the default of 3 minutes
+                        ' is kept.
+                        liTiempoDesconexion = CLng(Math.Truncate(TimeSpan.FromMilliseconds(liValor).TotalMinutes))
                     End If
                 Else
                     ' A missing parameter row is thrown only so the catch below logs it and falls
