@@ -39,6 +39,8 @@ Public Class TArchivo
             ' Counter key "PEDIDOWEB" is kept per company and branch. The returned value becomes
             ' PedidoWeb_id of the header and of all lines.
             Id = ContadorSucursal_Sig(_Cols.Emp_Id, _Cols.Suc_Id, "PEDIDOWEB")
+            ' The counter helper has already logged, set _MsgError and rolled back on -1.
+            If Id = -1 Then Return False
 
             ' The helpers fill _MsgError before returning False, so the thrown message carries
             ' their reason into the rollback path.
@@ -204,12 +206,11 @@ Public Class TArchivo
         Dim Query As TQuery
         Query = New TQuery(_Transaccion.Conexion)
 
-        Query.Selected(New TMax(New TField("A", "1"), "Maximo"))
-        Query.From(New TFrom("pritarix_Archivo_Encabezado", "A"))
+        Query.Selected(New TMax(New TField("A", "PedidoWeb_id"), "Maximo"))
+        Query.From(New TFrom("Inv_Pedido_Web_Encabezado", "A"))
 
 
         Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-        Query.Where(New TField("A", "PedidoWeb_id"), OperadoresFiltros.Igual, New TValue(_Cols.PedidoWeb_id))
         Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
         If Query.Open Then
@@ -329,6 +330,7 @@ Public Class TArchivo
 
             If Not Store.Execute Then Throw New Exception(Store.MSG_Error)
             Store.Data.TableName = "Cosecutivo"
+            If _Data.Tables.Contains("Cosecutivo") Then _Data.Tables.Remove("Cosecutivo")
             _Data.Tables.Add(Store.Data)
             Return Store.Data.Rows(0).Item("Valor")
         Catch ex As Exception
