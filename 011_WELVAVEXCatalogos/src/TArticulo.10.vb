@@ -91,7 +91,8 @@ Partial Public Class TArticulo
                 _Qry.OrdenBy("E", "Articulo_Nombre", TipoOrden.Ascendente)
             End With
             If (_Qry.Open) Then
-                ' _Data is not cleared here, so every call appends another table to it.
+                ' Clear runs before the add, so after this call _Data holds only this result.
+                Clear()
                 _Data.Tables.Add(_Qry.Data)
             Else
                 Throw New Exception(_Qry.MSG_Error)
@@ -152,6 +153,7 @@ Partial Public Class TArticulo
 
             End With
             If (_Qry.Open) Then
+                Clear()
                 _Data.Tables.Add(_Qry.Data)
             Else
                 Throw New Exception(_Qry.MSG_Error)
