@@ -85,7 +85,7 @@ Partial Public Class TArticulo
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
-            Return True
+            Return False
         End Try
     End Function
 
