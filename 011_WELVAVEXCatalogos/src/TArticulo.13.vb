@@ -153,7 +153,7 @@ Partial Public Class TArticulo
 
             Dim _Casa As New TJoin(TTipoJoin.Left, "Casa", "D", True)
             _Casa.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual_A, New TField("D", "Emp_Id"))
-            _Casa.Where(New TField("A", "Marca_Id"), Operadores_Relac_Valores.Igual_A, New TField("D", "Casa_Id"))
+            _Casa.Where(New TField("A", "Casa_Id"), Operadores_Relac_Valores.Igual_A, New TField("D", "Casa_Id"))
 
             Dim _Tipo As New TJoin(TTipoJoin.Left, "Tipo_Articulo", "E", True)
             _Tipo.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual_A, New TField("E", "Emp_Id"))
