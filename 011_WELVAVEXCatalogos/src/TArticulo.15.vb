@@ -92,7 +92,7 @@ Partial Public Class TArticulo
                            _Cols.Vigencia_Inicio = IIf(Not IsDBNull(.Item("Articulo_Vigencia_Inicio")), .Item("Articulo_Vigencia_Inicio"), "")
                            _Cols.Vigencia_Fin = IIf(Not IsDBNull(.Item("Articulo_Vigencia_Fin")), .Item("Articulo_Vigencia_Fin"), "")
                            _Cols.Datos_Garantia = IIf(Not IsDBNull(.Item("Articulo_Datos_Garantia")), .Item("Articulo_Datos_Garantia"), "")
-                           _Cols.Tiempo_Garantia = IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), "")
+                           _Cols.Tiempo_Garantia = IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), 0)
                            _Cols.Ultimo_costo = IIf(Not IsDBNull(.Item("Articulo_Ultimo_costo")), .Item("Articulo_Ultimo_costo"), "")
 
                            _Cols.Fecha_Act_UC = IIf(Not IsDBNull(.Item("Articulo_Fecha_Act_UC")), .Item("Articulo_Fecha_Act_UC"), "")
@@ -108,9 +108,9 @@ Partial Public Class TArticulo
                            ' check. A NULL arrives as DBNull.Value, so these columns are expected
                            ' to be filled in the row.
                            _Cols.Guardar_Serie = .Item("Articulo_Guardar_Serie")
-                           ' Tiempo_Garantia was already set above with a "" fallback. This
-                           ' later, unchecked assignment is the one that stays.
-                           _cols.Tiempo_Garantia = .Item("Articulo_Tiempo_Garantia")
+                           ' Tiempo_Garantia was already set above with a 0 fallback. This
+                           ' later assignment repeats it with the same fallback.
+                           _cols.Tiempo_Garantia = IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), 0)
                            _Cols.Unidad_Id_Longitud = .Item("Unidad_Id_Longitud")
                            _Cols.Largo_Producto = .Item("Articulo_Largo_Producto")
                            _Cols.Ancho_Producto = .Item("Articulo_Ancho_Producto")
