@@ -113,7 +113,7 @@ Partial Public Class TArticulo
             _Cols.AxPA_Costo = CType(.Item("AxPA_Costo"), Double)
             _Cols.AxPA_Monto_Bonificacion = CType(.Item("AxPA_Bonificacion_Monto"), Double)
             _Cols.Hijo_Hereda_Precio = CType(.Item("Articulo_Hijo_Hereda_Precio"), Boolean)
-            _Cols.Activo_Venta = CType(IIf(Not IsDBNull(.Item("Articulo_Activo_Venta")), .Item("Articulo_Activo_Venta"), ""), Boolean)
+            _Cols.Activo_Venta = CType(IIf(Not IsDBNull(.Item("Articulo_Activo_Venta")), .Item("Articulo_Activo_Venta"), False), Boolean)
             _Cols.Servicio_Externo = CType(.Item("Articulo_Servicio_Externo"), Boolean)
         End With
     End Sub
