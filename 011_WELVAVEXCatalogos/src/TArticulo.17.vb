@@ -10,7 +10,7 @@ Partial Public Class TArticulo
         Dim SQl As New TQuery(_Transaccion.Conexion)
 
         
-        SQl.Selected(New TField(" Max(RIGHT(A.Articulo_Id,CHARINDEX('-',A.Articulo_Id)-10))"))
+        SQl.Selected(New TField(" Max(RIGHT(A.Articulo_Id,LEN(A.Articulo_Id)-CHARINDEX('-',A.Articulo_Id)))"))
         SQl.From(New TFrom("Articulo", "A", True))
         SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
         SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
@@ -81,7 +81,7 @@ Partial Public Class TArticulo
         SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
         SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
 
-        If SQl.Open Then
+        If SQl.Open AndAlso SQl.RowCount > 0 Then
             If IsDBNull(SQl.Data.Rows(0)("Articulo_Variable_Consecutivo")) Then
                 Return 1
             Else
