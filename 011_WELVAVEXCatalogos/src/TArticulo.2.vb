@@ -15,8 +15,14 @@ Partial Public Class TArticulo
             End If
             Dim Factor As Integer = _Cols.Factor_Unitario
             _Cols.Factor_Unitario = 1
+            Dim Modificado As Boolean
+            Try
+                Modificado = ModificarArticulo()
+            Finally
+                _Cols.Factor_Unitario = Factor
+            End Try
 
-            If ModificarArticulo() Then
+            If Modificado Then
                 _Cols.Factor_Unitario = Factor
                 Dim Update As New TUpdate(_Transaccion.Conexion)
                 Update.Table = "Articulo"
