@@ -90,8 +90,11 @@ Partial Public Class TArticulo
 
                 If .Open Then
                     If .RowCount > 0 Then
-                        ' Only the first row's Existencia is compared against zero.
-                        Return .Data.Rows(0)("Existencia") > 0
+                        ' Any row with Existencia above zero counts as stock.
+                        For i As Integer = 0 To .Data.Rows.Count - 1
+                            If .Data.Rows(i)("Existencia") > 0 Then Return True
+                        Next
+                        Return False
                     Else
                         Return False
                     End If
