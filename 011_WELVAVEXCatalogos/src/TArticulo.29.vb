@@ -21,10 +21,10 @@ Partial Public Class TArticulo : Inherits TManagerTable
                 Return False
             End If
 
-            ' Lengths 8 and 13 always count the last digit as a check digit and drop it; 12
-            ' depends on the flag. Lengths 7, 11 and 14 are weighted in full.
+            ' Lengths 8, 13 and 14 always count the last digit as a check digit and drop it; 12
+            ' depends on the flag. Lengths 7 and 11 are weighted in full.
             Select Case pCodigo.Length
-                Case 8, 13
+                Case 8, 13, 14
                     xLongCodigo = pCodigo.Length - 1
                 Case 12
                     If pIncluyeDigitoValidador Then
