@@ -318,11 +318,9 @@ Partial Public Class TArticulo
             Qy.Selected(New TField("A", "Articulo_Id", "Id"))
             Qy.Selected(New TField("A", "Articulo_Nombre", "Nombre"))
             Qy.From(New TFrom("Articulo", "A", True))
-            If Param.TipoFiltro = TParam.CodigoPrincipal Then
-                Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-                Qy.Where(New TField("A", "Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-                Qy.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(Param.Articulo))
-            End If
+            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Qy.Where(New TField("A", "Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
+            Qy.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(Param.Articulo))
             Qy.OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)
 
             If Qy.Open Then
