@@ -221,6 +221,7 @@ Partial Public Class TArticulo
                 End If
             Else
                 MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "ListXNombreEmpresa")
+                _MsgError = sql.MSG_Error
                 Return False
             End If
         Catch ex As Exception
@@ -267,6 +268,7 @@ Partial Public Class TArticulo
                 End If
             Else
                 MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "ListXNombreEmpresa")
+                _MsgError = sql.MSG_Error
                 Return False
             End If
         Catch ex As Exception
