@@ -97,7 +97,7 @@ Partial Public Class TArticulo
                 mTUpdate.Where(New TField("B", "Emp_Id"), ,
                                              New TField("A", "Emp_Id"))
 
-                mTUpdate.Where(New TField("B", "Emp_Id"), ,
+                mTUpdate.Where(New TField("B", "Prov_Id"), ,
                                             New TValue(pProv_Id))
 
                 mTUpdate.Where(New TField("B", "Articulo_Id"), ,
@@ -220,17 +220,17 @@ Partial Public Class TArticulo
                 ' An axis is filtered only when both its start and end values are non-zero. A zero
                 ' on either side leaves that axis unfiltered.
                 If Param.PosicionX <> 0 And Param.PosicionXFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionX))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionXFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionX))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionXFin))
                 End If
                 If Param.PosicionY <> 0 And Param.PosicionYFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionY))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionYFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionY))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionYFin))
                 End If
 
                 If Param.PosicionZ <> 0 And Param.PosicionZFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionZ))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionZFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionZ))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionZFin))
                 End If
             End If
 
