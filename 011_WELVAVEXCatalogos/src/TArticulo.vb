@@ -360,7 +360,7 @@ Partial Public Class TArticulo
                     pArticuloAD.Col = Detalle
 
                     If Not pArticuloAD.Insert Then
-                        _MsgError = pArticuloAD.MSG_Error
+                        Throw New Exception(pArticuloAD.MSG_Error)
                     End If
 
                 Next
@@ -395,6 +395,7 @@ Partial Public Class TArticulo
             Dim sRegArticulo As New WELVAVEX.AccesoTablas.TRegArticulo
             Dim sParams As New WELVAVEX.AccesoTablas.ParamFilter
 
+            _Bitacora = New WELVAVEX.BITACORASQL.TBitacoraSQL
             sRegArticulo.Articulo_Id = _Cols.Articulo_Id
             sParams.Empresa = _Cols.Emp_Id
 
@@ -434,7 +435,7 @@ Partial Public Class TArticulo
             ' Each deleted table is recorded in TBitTablaBorrar with the article's Consecutivo,
             ' inside the same transaction as the delete.
             Dim pTablaBorrar As New TBitTablaBorrar(_Transaccion.Conexion)
-            pTablaBorrar.Col.Tabla_Nombre = "Articulo"
+            pTablaBorrar.Col.Tabla_Nombre = "Articulo_Atributo"
             pTablaBorrar.Col.Consecutivo = _Cols.Consecutivo
 
             If Not pTablaBorrar.Insert Then
@@ -577,12 +578,13 @@ Partial Public Class TArticulo
                         End If
 
                     Else
-                        Throw New Exception(sUpdate.MSG_Error)
+                        Throw New Exception(If(String.IsNullOrEmpty(sUpdate.MSG_Error), sUpdateI.MSG_Error, sUpdate.MSG_Error))
                     End If
                 End If
             Else
                 ' Insert has already logged and rolled back its own failure, and _MsgError holds
                 ' its message.
+                _Cols.Factor_Unitario = sFactor_Ori
                 Throw New Exception(_MsgError)
             End If
             Return True
@@ -679,6 +681,8 @@ Partial Public Class TArticulo
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(sQuery.MSG_Error)
             End If
 
         Catch ex As Exception
