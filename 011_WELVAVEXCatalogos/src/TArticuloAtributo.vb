@@ -57,9 +57,9 @@ Public Class TArticuloAtributo
 
                 'Recupera el Identity de a tabla
                 Dim Q As TQuery = New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT returns the last identity value issued for the table. It is read
-                ' by a second query after the insert has run.
-                Q.Selected(New TField("IDENT_CURRENT('Articulo_Atributo')"))
+                ' @@IDENTITY returns the last identity value issued in this session. It is read
+                ' by a second query on the same connection after the insert has run.
+                Q.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, Col.Id keeps its old value and Insert still returns True.
                 If Q.Open Then
                     _Cols.Id = Q.Data.Rows(0).Item(0)
@@ -151,11 +151,12 @@ Public Class TArticuloAtributo
 
             Dim Sql As New TQuery(_Transaccion.Conexion)
 
-            Sql.Selected(New TField("A", "Atributo_Id"))
+            Sql.Selected(New TField("A", "Articulo_Atributo_Id"))
             Sql.Selected(New TField("A", "Emp_Id"))
-            Sql.Selected(New TField("A", "Nombre"))
-            Sql.Selected(New TField("A", "Tipo"))
-            Sql.Selected(New TField("A", "Tipo_Orden"))
+            Sql.Selected(New TField("A", "Articulo_Id"))
+            Sql.Selected(New TField("A", "Atributo_Id"))
+            Sql.Selected(New TField("A", "Variacion"))
+            Sql.Selected(New TField("A", "Representar_Imagen"))
             Sql.From(New TFrom("Articulo_Atributo", "A", True))
 
             Sql.Where(New TField("Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
@@ -205,7 +206,7 @@ Public Class TArticuloAtributo
             'si esta presente este filtro 
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Sql.Where(New TField("A", "Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
             If Sql.Open Then
@@ -251,7 +252,7 @@ Public Class TArticuloAtributo
             'si esta presente este filtro 
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Sql.Where(New TField("A", "Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
             If Sql.Open Then
@@ -282,8 +283,8 @@ Public Class TArticuloAtributo
 
 
     ''' <summary>
-    ''' Returns one product's links with the attribute's type and name. The product and attribute
-    ''' filters apply only when TipoFiltro is TParam.Id.
+    ''' Returns one product's links with the attribute's type and name. The product filter applies
+    ''' only when TipoFiltro is TParam.Id.
     ''' </summary>
     Public Function Lista_Articulo(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As List(Of TRegArticuloAtributo)
         Try
@@ -306,8 +307,8 @@ Public Class TArticuloAtributo
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-                Sql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
             End If
+            Sql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
 
             If Sql.Open Then
                 If Sql.Data.Rows.Count > 0 Then
@@ -368,11 +369,11 @@ Public Class TArticuloAtributo
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-                Sql.Where(New TField("B", "Tipo"), OperadoresFiltros.Igual, New TValue("TE"))
-
-                Sql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
-                Sql.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Atributo_Id"))
             End If
+            Sql.Where(New TField("B", "Tipo"), OperadoresFiltros.Igual, New TValue("TE"))
+
+            Sql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
+            Sql.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Atributo_Id"))
 
             If Sql.Open Then
                 If Sql.Data.Rows.Count > 0 Then
@@ -613,7 +614,7 @@ Public Class TArticuloAtributo
         Dim A As DataRow = _Data.Tables(0).Rows(0)
 
 
-        _Cols.Id = A("Atributo_Id")
+        _Cols.Id = A("Articulo_Atributo_Id")
         _Cols.Emp_Id = A("Emp_Id")
         ' A null column becomes an empty string before it is assigned to the property.
         _Cols.Articulo_Id = IIf(Not IsDBNull(A("Articulo_Id")), A("Articulo_Id"), "")
