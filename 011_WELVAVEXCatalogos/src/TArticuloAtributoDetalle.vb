@@ -299,7 +299,7 @@ Public Class TArticuloAtributoDetalle : Inherits TManagerTable
 			Sql.Selected(New TField("A", "Articulo_Atributo_Detalle_Id", "Id"))
 			Sql.From(New TFrom("Articulo_Atributo_Detalle", "A", True))
 			If Param.TipoFiltro = TParam.Id Then
-				Sql.Where(New TField("A", "Id"), , New TValue(Param.Id))
+				Sql.Where(New TField("A", "Articulo_Atributo_Detalle_Id"), , New TValue(Param.Id))
 			End If
 			If Sql.Open = True Then
 				_Eof = (Sql.RowCount <= 0)
