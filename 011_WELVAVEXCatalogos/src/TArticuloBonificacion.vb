@@ -227,6 +227,8 @@ Public Class TArticuloBonificacion : Inherits TManagerTable
     ''' </summary>
     Public Function GuardarBonificaciones(pData As DataTable) As Boolean
         Try
+            ' The delete and the inserts share one transaction, so a failed insert keeps the old tiers.
+            _Transaccion.BeginTransaction()
             Dim odel As New TDelete(_Transaccion.Conexion)
             odel.Table = "Articulo_Bonificacion"
             odel.Where(New TField("emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))     'Requerido
@@ -238,19 +240,22 @@ Public Class TArticuloBonificacion : Inherits TManagerTable
                 For Each Reg As DataRow In pData.Rows
                     _Cols.Cantidad = Reg("Cantidad")
                     _Cols.Bonificacion = Reg("Bonificación")
-                    Insert()
+                    If Not Insert() Then Throw New Exception(_MsgError)
                 Next
-                ' The result reflects the delete only. Each Insert records its own failure in
-                ' _MsgError.
+                ' The result is False as soon as one Insert fails. That Insert records its own
+                ' failure in _MsgError.
+                _Transaccion.Commit()
                 Return True
             Else
                 Save_Msg(Me, odel.MSG_Error, "GuardarBonificaciones")
                 _MsgError = odel.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
@@ -265,7 +270,7 @@ Public Class TArticuloBonificacion : Inherits TManagerTable
             For Each Reg As DataRow In pData.Rows
                 _Cols.Cantidad = Reg("Cantidad")
                 _Cols.Bonificacion = Reg("Bonificación")
-                Insert()
+                If Not Insert() Then Return False
             Next
             Return True
         Catch ex As Exception
