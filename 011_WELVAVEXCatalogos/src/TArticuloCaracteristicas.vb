@@ -362,7 +362,9 @@ Public Class TArticuloCaracteristicas
             End If
             Return RetSave
         Catch ex As Exception
-            ' Exceptions return False without recording a message.
+            ' Exceptions record a message and return False.
+            MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
