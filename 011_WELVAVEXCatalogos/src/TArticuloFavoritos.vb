@@ -460,6 +460,9 @@ Public Class TArticuloFavoritos
                         pOrdenAct = .Data.Rows(0).Item("Articulo_Orden")
                         ' Example: the item at 4 swaps with the item at 3.
                         pOrdenSig = pOrdenAct - 1
+                        If (pOrdenSig < 1) Then
+                            Return True
+                        End If
 
                         ' ahora hay que buscar los opuestos
                         Dim pUpdate As TUpdate = New TUpdate(_Transaccion.Conexion)
@@ -735,6 +738,9 @@ Public Class TArticuloFavoritos
                         pOrdenAct = .Data.Rows(0).Item("Articulo_Orden")
                         ' Example: the item at 4 swaps with the item at 5.
                         pOrdenSig = pOrdenAct + 1
+                        If (pOrdenSig >= GetNext_Identity()) Then
+                            Return True
+                        End If
 
                         ' ahora hay que buscar los opuestos
                         Dim pUpdate As TUpdate = New TUpdate(_Transaccion.Conexion)
@@ -980,9 +986,9 @@ Public Class TArticuloFavoritos
 
         Try
             Dim pDia As Integer = 0
-            ' pDia runs from 0 for Sunday to 6 for Saturday, because DatePart with Sunday as the
-            ' first day gives 1 to 7. Example: on a Wednesday DatePart gives 4 and pDia is 3.
-            pDia = DatePart(DateInterval.Weekday, Now, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) - 1
+            ' pDia runs from 1 for Monday to 7 for Sunday, as the day flags Descuento_Dia1 to
+            ' Descuento_Dia7 do. Example: on a Wednesday pDia is 3.
+            pDia = DatePart(DateInterval.Weekday, Now, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1)
 
             ' ********************************************************************
             '                    PRECIO NETO - DEFINITIVO
@@ -1355,7 +1361,7 @@ Public Class TArticuloFavoritos
                         ' Only articles without a price-list price are collected, so an
                         ' article-level discount never reaches an article priced by a list.
                         Lista_Precio_Articulo.ForEach(AddressOf Obtiene_Articulos_Sin_Lista_Precio)
-                        If (Lista_Precio_Articulo.Count = 0) Then
+                        If (String.IsNullOrEmpty(_Articulos_Sin_Lista_Precio)) Then
                             _Articulos_Sin_Lista_Precio = "''"
                         End If
 
@@ -1419,7 +1425,7 @@ Public Class TArticuloFavoritos
                         ' Collects the category ids of articles without a list price for the
                         ' category discount query.
                         Lista_Precio_Articulo.ForEach(AddressOf Obtiene_Categorias_Sin_Lista_Precio)
-                        If (Lista_Precio_Articulo.Count = 0) Then
+                        If (String.IsNullOrEmpty(_Categorias)) Then
                             _Categorias = "0"
                         End If
 
@@ -1485,7 +1491,7 @@ Public Class TArticuloFavoritos
                         ' Collects the department ids of articles without a list price for the
                         ' department discount query.
                         Lista_Precio_Articulo.ForEach(AddressOf Obtiene_Departamentos_Sin_Lista_Precio)
-                        If (Lista_Precio_Articulo.Count = 0) Then
+                        If (String.IsNullOrEmpty(_Departamentos)) Then
                             _Departamentos = "0"
                         End If
 
@@ -1552,7 +1558,7 @@ Public Class TArticuloFavoritos
                         ' Rebuilt from the same list and by the same rule as before the article
                         ' discount query.
                         Lista_Precio_Articulo.ForEach(AddressOf Obtiene_Articulos_Sin_Lista_Precio)
-                        If (Lista_Precio_Articulo.Count = 0) Then
+                        If (String.IsNullOrEmpty(_Articulos_Sin_Lista_Precio)) Then
                             _Articulos_Sin_Lista_Precio = "''"
                         End If
 
@@ -1584,6 +1590,7 @@ Public Class TArticuloFavoritos
 
                                     Lista_descuentos_monetarios_proveedores = _
                                         (From r As DataRow In .Data.Rows
+                                            Where Not IsDBNull(r("Descuento_Id"))
                                             Select New TDescuentoArticulo With {.Emp_Id = r("Emp_Id"), _
                                                                                .Articulo_Id = r("Articulo_Id"), _
                                                                                 .Descuento_Id = r("Descuento_Id"), _
@@ -1891,7 +1898,7 @@ Public Class TArticuloFavoritos
                 End If
             Else
                 If pListaArticulos.Cliente_Lista_Precio_Id = 0 Then
-                    If Not _Categorias.Contains(pListaArticulos.Categoria_Id.ToString) Then
+                    If Not ("," & _Categorias & ",").Contains("," & pListaArticulos.Categoria_Id.ToString & ",") Then
                         _Categorias &= "," & pListaArticulos.Categoria_Id
                     End If
                 End If
@@ -1915,7 +1922,7 @@ Public Class TArticuloFavoritos
                 End If
             Else
                 If pListaArticulos.Cliente_Lista_Precio_Id = 0 Then
-                    If Not _Departamentos.Contains(pListaArticulos.Depto_Id.ToString) Then
+                    If Not ("," & _Departamentos & ",").Contains("," & pListaArticulos.Depto_Id.ToString & ",") Then
                         _Departamentos &= "," & pListaArticulos.Depto_Id
                     End If
                 End If
