@@ -73,4 +73,20 @@ Public Class QueryTests
         Assert.Equal(_Conexion.ErrorDB, i.MSG_Error)
         Assert.Equal(0, i.RowAfected)
     End Sub
+
+    <Fact>
+    Public Sub Or_agrupado_sin_and_abre_el_where_y_Clear_lo_quita()
+        Dim q As New TQuery(_Conexion)
+        q.Selected(New TField("A", "Rol_Id"))
+        q.From(New TFrom("Seg_Rol", "A"))
+        q.WhereOR(New TWhere(New TField("A", "Rol_Nivel"), , New TValue(1)), New TWhere(New TField("A", "Rol_Padre"), , New TValue(2)), True)
+        q.Genere_Query()
+        Assert.Equal("Select A.Rol_Id From dbo.Seg_Rol A WITH(NOLOCK) WHERE ( ( A.Rol_Nivel = 1 AND A.Rol_Padre = 2) )", Plano(q.SQL))
+
+        q.Clear()
+        q.Selected(New TField("A", "Rol_Id"))
+        q.From(New TFrom("Seg_Rol", "A"))
+        q.Genere_Query()
+        Assert.Equal("Select A.Rol_Id From dbo.Seg_Rol A WITH(NOLOCK)", Plano(q.SQL))
+    End Sub
 End Class
