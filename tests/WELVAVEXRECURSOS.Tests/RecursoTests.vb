@@ -82,4 +82,22 @@ Public Class RecursoTests
         Assert.Equal(3, CInt(Escalar("Select Recurso_Estado From Recurso Where Emp_id = @p0 And Recurso_id = @p1", _Empresa, vId)))
         Assert.Equal(8, CInt(Escalar("Select Usuario_id_Autorizado From Recurso_Bitacora Where Consecutivo_id = @p0 And Recurso_Estado = 3", vBitacora)))
     End Sub
+
+    <Fact>
+    Public Sub Modificar_Y_Borrar_SoloTocanEseRecurso()
+        Dim vNombre = "Impresora " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim vId = Recurso_Nuevo(vNombre)
+        Dim vOtro = Recurso_Nuevo(vNombre & " B")
+        Dim vRecurso As New TRecurso(Conexion())
+        vRecurso.Col.Emp_id = _Empresa
+        vRecurso.Col.Recurso_id = vId
+        Assert.True(vRecurso.ListKey())
+        vRecurso.Col.Nombre = vNombre & " C"
+        Assert.True(vRecurso.Modify(), vRecurso.MSG_Error)
+        Assert.Equal(vNombre & " C", Escalar("Select Recurso_Nombre From Recurso Where Emp_id = @p0 And Recurso_id = @p1", _Empresa, vId))
+        Assert.Equal(vNombre & " B", Escalar("Select Recurso_Nombre From Recurso Where Emp_id = @p0 And Recurso_id = @p1", _Empresa, vOtro))
+        Assert.True(vRecurso.Remove(), vRecurso.MSG_Error)
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Recurso Where Emp_id = @p0 And Recurso_id = @p1", _Empresa, vId)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Recurso Where Emp_id = @p0 And Recurso_id = @p1", _Empresa, vOtro)))
+    End Sub
 End Class
