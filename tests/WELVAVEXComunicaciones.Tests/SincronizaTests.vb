@@ -77,4 +77,33 @@ Public Class SincronizaTests
         Assert.Equal("No se completo el guardado de sucursales", vNueva.MSG_Error)
         Assert.Null(Sesion(0).Ultima_Sincronizacion())
     End Sub
+
+    <Fact>
+    Public Sub Sesiones_de_otro_tipo_con_el_mismo_numero_no_se_tocan()
+        For Each vTipo In {"CAT", "TRA"}
+            Dim vNueva = Sesion(0)
+            With vNueva.Col
+                .Tipo = vTipo
+                .Fecha = New Date(2026, 5, 6, 7, 8, 9)
+                .Estructura_Ruta = "estructura.xml"
+                .Registros_Ruta = "registros.xml"
+                .Usuarios_Ruta = "usuarios.xml"
+                .Estado = "Sinc"
+                .Detalle = New DataSet
+                Dim vArchivos = .Detalle.Tables.Add("Archivos")
+                vArchivos.Columns.Add("Suc_Id", GetType(Integer))
+                vArchivos.Columns.Add("Archivo", GetType(String))
+                vArchivos.Rows.Add(1, vTipo & "1.xml")
+            End With
+            Assert.True(vNueva.Insert_Sincronizacion(), vNueva.MSG_Error)
+        Next
+
+        Assert.True(Sesion(1).Actualizar_Detalle())
+        Dim vOtra = Sesion(1)
+        vOtra.Col.Tipo = "TRA"
+        Assert.Equal("TRA1.xml", CStr(Assert.Single(vOtra.Sincronizacion_Detalle().Rows.Cast(Of DataRow)())("Registros")))
+        vOtra = Sesion(0)
+        vOtra.Col.Tipo = "TRA"
+        Assert.Equal("Sinc", vOtra.Ultima_Sincronizacion().Estado)
+    End Sub
 End Class
