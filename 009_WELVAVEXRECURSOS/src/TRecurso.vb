@@ -54,10 +54,10 @@ Public Class TRecurso
             Dim Sentencia As New TInsert(_Transaccion.Conexion)
             Sentencia.Table = "Recurso"
             Sentencia.Into("Emp_id", New TValue(_Cols.Emp_id))
-            ' The id comes from GetNext_Identity, not from _Cols.Recurso_id. The new id is not
-            ' written back to _Cols, so Col.Recurso_id still holds its earlier value after the
-            ' insert.
-            Sentencia.Into("Recurso_id", New TValue(GetNext_Identity()))
+            ' The id comes from GetNext_Identity and is stored in _Cols.Recurso_id, so after the
+            ' insert Col.Recurso_id holds the new id.
+            _Cols.Recurso_id = GetNext_Identity()
+            Sentencia.Into("Recurso_id", New TValue(_Cols.Recurso_id))
             Sentencia.Into("Recurso_Nombre", New TValue(_Cols.Nombre))
             Sentencia.Into("Recurso_Estado", New TValue(_Cols.Estado))
             Sentencia.Into("Nivel1_id", New TValue(_Cols.Nivel1_id))
