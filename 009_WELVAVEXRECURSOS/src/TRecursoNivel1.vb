@@ -38,8 +38,9 @@ Public Class TRecursoNivel1
             ' Ahora Cargo los Campos a Insertar
             mySql.Into("Emp_id", New TValue(_Cols.Emp_id))
             ' The id comes from GetNext_Identity, so any Nivel1_id already in _Cols is ignored
-            ' here and is not updated with the new value.
-            mySql.Into("Nivel1_id", New TValue(GetNext_Identity()))
+            ' here and replaced with the new value.
+            _Cols.Nivel1_id = GetNext_Identity()
+            mySql.Into("Nivel1_id", New TValue(_Cols.Nivel1_id))
             mySql.Into("Nivel1_Nombre", New TValue(_Cols.Nombre))
             mySql.Into("Nivel1_Email", New TValue(_Cols.Email))
             mySql.Into("Nivel1_Notificar", New TValue(_Cols.Notificar))
