@@ -31,9 +31,10 @@ Public Class TRecursoNivel3
             SQL.Into("Emp_id", New TValue(_Cols.Emp_id))
             SQL.Into("Nivel1_id", New TValue(_Cols.Nivel1_id))
             SQL.Into("Nivel2_id", New TValue(_Cols.Nivel2_id))
-            ' The number comes from GetNext_Identity, not from _Cols.Nivel3_id, and is not written
-            ' back into _Cols, so after Insert _Cols.Nivel3_id does not hold the new key.
-            SQL.Into("Nivel3_id", New TValue(GetNext_Identity()))
+            ' The number comes from GetNext_Identity and is stored in _Cols.Nivel3_id, so after
+            ' Insert _Cols.Nivel3_id holds the new key.
+            _Cols.Nivel3_id = GetNext_Identity()
+            SQL.Into("Nivel3_id", New TValue(_Cols.Nivel3_id))
             SQL.Into("Nivel3_Nombre", New TValue(_Cols.Nombre))
             SQL.Into("Nivel3_Email", New TValue(_Cols.Email))
             SQL.Into("Nivel3_Notificar", New TValue(_Cols.Notificar))
