@@ -26,9 +26,10 @@ Public Class TRecursoUso
         Try
             Dim mSQL As New WELVAVEX.AccesoDatos.TInsert(_Transaccion.Conexion)
             mSQL.Table = "Recurso_Uso"
-            ' The key is computed here at insert time; any Uso_id already set in _Cols is not
-            ' used.
-            mSQL.Into("Uso_id", New TValue(GetNext_Identity()))
+            ' The key is computed here at insert time and replaces any Uso_id already set in
+            ' _Cols.
+            _Cols.Uso_id = GetNext_Identity()
+            mSQL.Into("Uso_id", New TValue(_Cols.Uso_id))
             mSQL.Into("Uso_Nombre", New TValue(_Cols.Nombre))
             mSQL.Into("Fec_Ult_Actualizacion", New TValue(_Cols.Ult_Actualizacion))
             If mSQL.Execute Then
