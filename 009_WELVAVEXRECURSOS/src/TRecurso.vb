@@ -612,13 +612,13 @@ Public Class TRecurso
             If IsDBNull(Sentencia.Data.Rows(0).Item("Maximo")) Then
                 ' An empty table gives a NULL maximum, so the first id is 1. Otherwise the id is
                 ' the maximum plus one, for example 41 becomes 42. The maximum covers every row of
-                ' Recurso, not just one Emp_id. A failed query also returns 1.
+                ' Recurso, not just one Emp_id.
                 Return 1
             Else
                 Return Sentencia.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sentencia.MSG_Error)
         End If
 
     End Function
