@@ -284,8 +284,8 @@ Public Class TRecursoNivel3
                 Return CLng(SQL.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1, the same as an empty parent.
-            Return 1
+            ' A failed query raises its error instead of yielding a number.
+            Throw New Exception(SQL.MSG_Error)
         End If
     End Function
 End Class
