@@ -207,8 +207,8 @@ Public Class TRecursoUso
                 Return mSQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, and no error is recorded.
-            Return 1
+            ' A failed query raises its error, so that Insert records it.
+            Throw New Exception(mSQL.MSG_Error)
         End If
 
     End Function
