@@ -85,8 +85,8 @@ Public Class TRecibos : Inherits TManagerTable
 
             If _Q1.Open Then
                 ' List_FormaPago and List_Documentos run once per receipt and reset _Eof and
-                ' _MsgError themselves. After the loop, these fields hold whatever the last nested
-                ' call left.
+                ' _MsgError themselves. After the loop _Eof is set again from the receipt count,
+                ' while _MsgError holds whatever the last nested call left.
                 _Eof = _Q1.RowCount <= 0
                 _MsgError = ""
 
@@ -125,6 +125,7 @@ Public Class TRecibos : Inherits TManagerTable
                     regt.DetalleDocumentos = List_Documentos(regt)
                     _Cols.Add(regt)
                 Next
+                _Eof = _Q1.RowCount <= 0
                 Return True
             Else
                 Save_Msg(Me, _Q1.MSG_Error, "List")
