@@ -103,8 +103,8 @@ Public Class TNotasCxC
             Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TField("E", "Suc_Id"))
 
             If Query.Open Then
-                ' Each List_Detalle call overwrites _Eof and _MsgError. After the loop they
-                ' reflect the last note's detail query, not the header query.
+                ' Each List_Detalle call overwrites _Eof and _MsgError. After the loop _Eof is
+                ' set again from the header query; _MsgError reflects the last note's detail query.
                 _Eof = (Query.RowCount <= 0)
                 _MsgError = ""
                 For Each row As DataRow In Query.Data.Rows
@@ -142,6 +142,7 @@ Public Class TNotasCxC
                         _Cols.Add(reg)
                     End If
                 Next
+                _Eof = (Query.RowCount <= 0)
                 ' This returns True even when some headers were dropped or nothing matched.
                 Return True
             Else
