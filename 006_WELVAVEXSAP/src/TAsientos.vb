@@ -189,6 +189,7 @@ Public Class TAsientos
                         _Cols.Add(Reg)
                     End If
                 Next
+                Me._Eof = Sql.RowCount <= 0
                 Return True
             Else
                 Metodos.Save_Msg(Me, Sql.MSG_Error, "List")
