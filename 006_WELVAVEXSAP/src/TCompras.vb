@@ -132,8 +132,8 @@ Public Class TCompras
             oSql.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Suc_Id"))
 
             If oSql.Open Then
-                ' Set from the row count before any detail query runs, and each List_Detalle call
-                ' overwrites it afterwards.
+                ' Set from the row count before any detail query runs; each List_Detalle call
+                ' overwrites it, so it is set again after the loop.
                 _Eof = oSql.RowCount <= 0
                 _MsgError = ""
 
@@ -172,6 +172,7 @@ Public Class TCompras
 
                 Next
 
+                _Eof = oSql.RowCount <= 0
                 Return True
             Else
                 MENSAJES.Metodos.Save_Msg(Me, oSql.MSG_Error, "List")
@@ -301,8 +302,7 @@ Public Class TCompras
             oSql.OrdenBy(New AccesoDatos.TField("A", "Orden"), AccesoDatos.TipoOrden.Ascendente)
 
             If oSql.Open Then
-                ' This overwrites the _Eof that List set, so after List it reflects the last
-                ' detail query.
+                ' This overwrites the _Eof that List set; List sets it again after its loop.
                 _Eof = oSql.RowCount <= 0
                 _MsgError = ""
 
