@@ -70,7 +70,7 @@ Partial Public Class TArticulo
             _Cols.Vigencia_Inicio = IIf(Not IsDBNull(.Item("Articulo_Vigencia_Inicio")), .Item("Articulo_Vigencia_Inicio"), "")
             _Cols.Vigencia_Fin = IIf(Not IsDBNull(.Item("Articulo_Vigencia_Fin")), .Item("Articulo_Vigencia_Fin"), "")
             _Cols.Datos_Garantia = IIf(Not IsDBNull(.Item("Articulo_Datos_Garantia")), .Item("Articulo_Datos_Garantia"), "")
-            _Cols.Tiempo_Garantia = IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), "")
+            _Cols.Tiempo_Garantia = IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), 0)
             _Cols.Ultimo_costo = IIf(Not IsDBNull(.Item("Articulo_Ultimo_costo")), .Item("Articulo_Ultimo_costo"), "")
             _Cols.Fecha_Act_UC = IIf(Not IsDBNull(.Item("Articulo_Fecha_Act_UC")), .Item("Articulo_Fecha_Act_UC"), "")
             _Cols.Sugerencia = IIf(Not IsDBNull(.Item("Articulo_Sugerencia")), .Item("Articulo_Sugerencia"), "")
@@ -82,10 +82,8 @@ Partial Public Class TArticulo
             ' check. The query must return non-null values for them, or the conversion throws
             ' InvalidCastException.
             _Cols.Guardar_Serie = CType(.Item("Articulo_Guardar_Serie"), Boolean)
-            ' Tiempo_Garantia is assigned a second time here. This strict Integer conversion
-            ' replaces the null-checked value set earlier, so the warranty column must be non-null
-            ' by this point.
-            _Cols.Tiempo_Garantia = CType(.Item("Articulo_Tiempo_Garantia"), Integer)
+            ' Tiempo_Garantia is assigned a second time here, with the same 0 fallback on null.
+            _Cols.Tiempo_Garantia = CType(IIf(Not IsDBNull(.Item("Articulo_Tiempo_Garantia")), .Item("Articulo_Tiempo_Garantia"), 0), Integer)
             _Cols.Unidad_Id_Longitud = CType(.Item("Unidad_Id_Longitud"), Integer)
             _Cols.Largo_Producto = CType(.Item("Articulo_Largo_Producto"), Double)
             _Cols.Ancho_Producto = CType(.Item("Articulo_Ancho_Producto"), Double)
