@@ -118,6 +118,20 @@ Public Class ArticuloTests
     End Sub
 
     <Fact>
+    Public Sub Consulta_DeArticuloSinTiempoDeGarantia_LoCarga()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "G" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Assert.True(Articulo_Nuevo(vEmpresa, vCodigo, "Licuadora").Insert())
+        Escalar("Update Articulo Set Articulo_Tiempo_Garantia = Null Where Emp_Id = @p0 And Articulo_Id = @p1", vEmpresa, vCodigo)
+        Dim vConsulta As New TArticulo(Conexion())
+        vConsulta.Col.Emp_Id = vEmpresa
+        vConsulta.Col.Articulo_Id = vCodigo
+        Assert.True(vConsulta.ListKey(), vConsulta.MSG_Error)
+        Assert.Equal("Licuadora", vConsulta.Col.Nombre)
+        Assert.Equal(0, vConsulta.Col.Tiempo_Garantia)
+    End Sub
+
+    <Fact>
     Public Sub CodigoDeBarras_CalculaElDigito_YRechazaLoInvalido()
         Dim vArticulo As New TArticulo(Conexion())
         Assert.True(vArticulo.Validar_Codigo_Barra("4006381333930", "GTIN", True))
@@ -188,6 +202,79 @@ Public Class CatalogoTests
         Assert.Equal(101L, CLng(Escalar("Select Resolucion_Doc_Sig_Numero From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 2", vEmpresa)))
         Assert.Equal("IN", CStr(Escalar("Select Resolucion_Estado From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 1", vEmpresa)))
         Assert.Equal("PE", CStr(Escalar("Select Resolucion_Estado From Sucursal_Resolucion Where Emp_Id = @p0 And Detalle_Id = 3", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub ProveedorFtp_ListaPorNumero_SoloDeSuEmpresa()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vOtra = Empresa_Nueva()
+        For Each vFila In {New Object() {vEmpresa, "ftp.propio"}, New Object() {vOtra, "ftp.ajeno"}}
+            Escalar("Delete From Proveedor_Ftp Where Emp_Id = @p0", vFila(0))
+            Escalar("Insert Into Proveedor_Ftp (Emp_Id, Ftp_Id, Ftp_Nombre) Values (@p0, 1, @p1)", vFila(0), vFila(1))
+        Next
+        Dim vFtp As New TProveedor_Ftp(Conexion())
+        Dim vFiltro As New WELVAVEX.AccesoTablas.ParamFilter With {.TipoFiltro = TParam.ClaveId, .Id = 1, .Empresa = vEmpresa}
+        Assert.True(vFtp.List(vFiltro), vFtp.MSG_Error)
+        Assert.Equal(1, vFtp.Data.Tables(0).Rows.Count)
+        Assert.Equal("ftp.propio", vFtp.Data.Tables(0).Rows(0)("Nombre"))
+    End Sub
+
+    <Fact>
+    Public Sub Favoritos_ElPrimeroNoSube_YElUltimoNoBaja()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From PV_Favoritos_Articulos Where Emp_Id = @p0", vEmpresa)
+        For Each vFila In {New Object() {"CAFE", 1}, New Object() {"TE", 2}}
+            Escalar("Insert Into PV_Favoritos_Articulos (Emp_Id, Categoria_Id, Articulo_Id, Articulo_Orden) Values (@p0, 5, @p1, @p2)", vEmpresa, vFila(0), vFila(1))
+        Next
+        Dim vFavorito As New TArticuloFavoritos(Conexion())
+        vFavorito.Col.Emp_Id = vEmpresa
+        vFavorito.Col.Categoria_Id = 5
+        vFavorito.Col.Articulo_Id = "CAFE"
+        Assert.True(vFavorito.Subir_Nivel(), vFavorito.MSG_Error)
+        vFavorito.Col.Articulo_Id = "TE"
+        Assert.True(vFavorito.Bajar_Nivel(), vFavorito.MSG_Error)
+        Assert.Equal(1, CInt(Escalar("Select Articulo_Orden From PV_Favoritos_Articulos Where Emp_Id = @p0 And Articulo_Id = 'CAFE'", vEmpresa)))
+        Assert.Equal(2, CInt(Escalar("Select Articulo_Orden From PV_Favoritos_Articulos Where Emp_Id = @p0 And Articulo_Id = 'TE'", vEmpresa)))
+        ' A move inside the run still swaps the two neighbours.
+        Assert.True(vFavorito.Subir_Nivel(), vFavorito.MSG_Error)
+        Assert.Equal(1, CInt(Escalar("Select Articulo_Orden From PV_Favoritos_Articulos Where Emp_Id = @p0 And Articulo_Id = 'TE'", vEmpresa)))
+        Assert.Equal(2, CInt(Escalar("Select Articulo_Orden From PV_Favoritos_Articulos Where Emp_Id = @p0 And Articulo_Id = 'CAFE'", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Dashboard_ListaSoloLosRolesConPermisoDelModulo()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vConPermiso = 900000 + vEmpresa
+        Dim vSinPermiso = 800000 + vEmpresa
+        Escalar("Delete From Seg_Empresa_x_Rol Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Seg_Menu_x_Rol Where Rol_Id In (@p0, @p1)", vConPermiso, vSinPermiso)
+        Escalar("Insert Into Seg_Empresa_x_Rol (Emp_Id, Rol_Id, ExR_Fec_Actualizacion) Values (@p0, @p1, @p2)", vEmpresa, vConPermiso, Today)
+        Escalar("Insert Into Seg_Empresa_x_Rol (Emp_Id, Rol_Id, ExR_Fec_Actualizacion) Values (@p0, @p1, @p2)", vEmpresa, vSinPermiso, Today)
+        Escalar("Insert Into Seg_Menu_x_Rol (Modulo_Id, Menu_Id, Rol_Id) Values (38, 1, @p0)", vConPermiso)
+        Escalar("Insert Into Seg_Menu_x_Rol (Modulo_Id, Menu_Id, Rol_Id) Values (12, 1, @p0)", vSinPermiso)
+        Dim vRoles = New TSegEmpresaXRolDash(Conexion()).SegEmpresaXRol_ListaDashboard()
+        Assert.NotNull(vRoles)
+        Assert.Contains(vRoles, Function(r) r.Emp_Id = vEmpresa AndAlso r.Rol_Id = vConPermiso)
+        Assert.DoesNotContain(vRoles, Function(r) r.Emp_Id = vEmpresa AndAlso r.Rol_Id = vSinPermiso)
+    End Sub
+
+    <Fact>
+    Public Sub Bonificaciones_ConUnaFilaQueNoEntra_ConservaLasAnteriores()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Articulo_Bonificacion Where emp_id = @p0", vEmpresa)
+        Escalar("Insert Into Articulo_Bonificacion (emp_id, Prov_Id, Articulo_Id, Bonificacion_Cantidad, Bonificacion_Bonificacion) Values (@p0, 7, 'ARROZ', 10, 1)", vEmpresa)
+        Dim vEscalones As New DataTable()
+        vEscalones.Columns.Add("Cantidad", GetType(Double))
+        vEscalones.Columns.Add("Bonificación", GetType(Double))
+        vEscalones.Rows.Add(20.0, 3.0)
+        vEscalones.Rows.Add(50.0, DBNull.Value)
+        Dim vBonificacion As New TArticuloBonificacion(Conexion())
+        vBonificacion.Col.Emp_Id = vEmpresa
+        vBonificacion.Col.Prov_Id = 7
+        vBonificacion.Col.Articulo_id = "ARROZ"
+        Assert.False(vBonificacion.GuardarBonificaciones(vEscalones))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Articulo_Bonificacion Where emp_id = @p0", vEmpresa)))
+        Assert.Equal(10.0, CDbl(Escalar("Select Bonificacion_Cantidad From Articulo_Bonificacion Where emp_id = @p0", vEmpresa)))
     End Sub
 
     <Fact>
