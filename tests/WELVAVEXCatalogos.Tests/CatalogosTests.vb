@@ -132,6 +132,22 @@ Public Class ArticuloTests
     End Sub
 
     <Fact>
+    Public Sub Lote_DaSuExistenciaConDecimales()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "L" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Articulo_x_Bodega_x_Lote (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, Lote_Numero, Lote_Existencia, Lote_Fecha_Vencimiento) " &
+                "Values (@p0, 3, 4, @p1, 'L-01', 2.75, @p2)", vEmpresa, vCodigo, #6/30/2027#)
+        Dim vBodega As New TArticuloXBodega(Conexion())
+        vBodega.Col.Emp_Id = vEmpresa
+        vBodega.Col.Suc_Id = 3
+        vBodega.Col.Bodega_Id = 4
+        vBodega.Col.Articulo_Id = vCodigo
+        Assert.True(vBodega.Detalle_x_Lote("L-01"), vBodega.MSG_Error)
+        Assert.Equal(2.75, vBodega.ColxLote.Existencia)
+        Assert.Equal(#6/30/2027#, vBodega.ColxLote.Fecha_Vencimiento)
+    End Sub
+
+    <Fact>
     Public Sub CodigoDeBarras_CalculaElDigito_YRechazaLoInvalido()
         Dim vArticulo As New TArticulo(Conexion())
         Assert.True(vArticulo.Validar_Codigo_Barra("4006381333930", "GTIN", True))
