@@ -68,9 +68,7 @@ Public Class TRegDescuentoVentaArticulo
     Public Sub Initialize()
         _Emp_Id = 0
         _Descuento_Id = 0
-        ' Articulo_Id is a String, so assigning 0 stores the text "0", not an empty string. Code
-        ' that checks for "no item" after a reset must expect "0".
-        _Articulo_Id = 0
+        _Articulo_Id = ""
         ' Converted from text on assignment. The reset date is 1900-01-01, not DateTime.MinValue.
         _Fec_Actualizacion = "1900/01/01"
         _Consecutivo = 0

@@ -58,8 +58,7 @@ Public Class TRegDescuentoVentaArticuloExcluido
     Public Sub Initialize()
         _Emp_Id = 0
         _Descuento_Id = 0
-        ' Articulo_Id is a String, so this stores the text "0" rather than an empty string.
-        _Articulo_Id = 0
+        _Articulo_Id = ""
         ' Reset date is 1900-01-01, converted from text on assignment.
         _Fec_Actualizacion = "1900/01/01"
         _Consecutivo = 0
