@@ -156,7 +156,7 @@ Partial Public Class TSugerido
 
             _ComplementoSQL = New System.Text.StringBuilder("")
             _ComplementoSQL.Append("Alter Table " & _TablaTemp & " add Emp_Id smallint ")
-            _ComplementoSQL.Append("Alter Table " & _TablaTemp & " add Articulo_Id Varchar(13) ")
+            _ComplementoSQL.Append("Alter Table " & _TablaTemp & " add Articulo_Id Varchar(50) ")
 
             Using _Cnn As SqlClient.SqlConnection = New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
                Dim _Cmd As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" & _TablaTemp & "') Begin " & _ComplementoSQL.ToString & "  End", _Cnn)
@@ -226,9 +226,9 @@ Partial Public Class TSugerido
                   _ComplementoSQL2.Append("Suc_Id Smallint,")
                   _ComplementoSQL2.Append("Bodega_Id Smallint,")
                   _ComplementoSQL2.Append("CEDI_Id Smallint,")
-                  _ComplementoSQL2.Append("Articulo_Id Varchar(13),")
-                  _ComplementoSQL2.Append("Articulo_Codigo_Hijo Varchar(13),")
-                  _ComplementoSQL2.Append("Articulo_Codigo_Padre Varchar(13),")
+                  _ComplementoSQL2.Append("Articulo_Id Varchar(50),")
+                  _ComplementoSQL2.Append("Articulo_Codigo_Hijo Varchar(50),")
+                  _ComplementoSQL2.Append("Articulo_Codigo_Padre Varchar(50),")
                   _ComplementoSQL2.Append("Cantidad Varchar(25),")
                   _ComplementoSQL2.Append(")")
 
