@@ -73,6 +73,17 @@ Public Class CatalogoTests
         Assert.Null(New WCFCatalogo().Bancos_ListaFAS("no-es-una-llave", 1, Emp))
     End Sub
 
+    ' Exchange rates: the rate of a currency on a date is the last one dated on or before it.
+    <Fact>
+    Public Sub MonedaCambio_LaTasaDeUnaFecha()
+        Dim llave = Token()
+        Dim monedaId = Id(New WCFCatalogoAux().Moneda_Insert(llave, New TRegMoneda With {.Emp_Id = Emp, .Nombre = "Moneda cambio 15", .Simbolo = "$", .Activa = True, .Codigo_Interfaz = ""}))
+        Assert.Equal("", New WCFCatalogoAux().Moneda_Cambio_Insert(llave, New TRegMonedaCambio With {.Emp_Id = Emp, .Moneda_Id = monedaId, .Fecha_Id = New Date(2024, 1, 1), .Monto = 500}))
+        Assert.Equal("", New WCFCatalogoAux().Moneda_Cambio_Insert(llave, New TRegMonedaCambio With {.Emp_Id = Emp, .Moneda_Id = monedaId, .Fecha_Id = New Date(2024, 3, 1), .Monto = 520}))
+        Assert.Equal(500.0, New WCFCatalogoAux().Moneda_Cambio_ListKey(llave, Emp, monedaId, New Date(2024, 2, 15)).Monto)
+        Assert.Equal(520.0, New WCFCatalogoAux().Moneda_Cambio_ListKey(llave, Emp, monedaId, New Date(2024, 3, 1)).Monto)
+    End Sub
+
     ' Org structure: a zone.
     <Fact>
     Public Sub Zonas_IdaYVuelta()
