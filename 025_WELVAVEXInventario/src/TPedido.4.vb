@@ -9,7 +9,7 @@ Partial Public Class TPedido
 
     ''' <summary>
     ''' Returns the item's CEDI stock net of committed quantity, counted through its parent and
-    ''' child packaging. Any failure returns 0 and drops whatever had already been added.
+    ''' child packaging. Any failure is recorded and passed on to the caller.
     ''' </summary>
     Private Function Devuelve_Existencias_Padre_Hijo(pParam As ParamFilter, pRow As DataRow) As Double
         Dim Mysql As New TQuery(Me._Transaccion.Conexion), Existencia_Padre As Double = 0, Factor_Articulo As Double = 0
@@ -17,7 +17,7 @@ Partial Public Class TPedido
             '1.  Buscar la existencia del articulo hijo a partir de los datos del articulo del cursor actual
             '2.  Buscar la existencia del articulo padre
             '3.  Calcular la existencia de acuerdo al factor unitario del articulo
-            If pRow("Articulo_Codigo_Padre") <> "" Then
+            If pRow("Articulo_Codigo_Padre").ToString <> "" Then
                 '1.  Buscar la existencia del articulo padre
                 Mysql.Selected(New TField("A", "Articulo_Factor_Unitario"))
                 Mysql.From(New TFrom("Articulo", "A", True))
@@ -52,7 +52,7 @@ Partial Public Class TPedido
             End If
             ' This runs even when a parent was found, and both results add to the same total.
             ' A row with both codes blank returns 0.
-            If pRow("Articulo_Codigo_Hijo") <> "" Then
+            If pRow("Articulo_Codigo_Hijo").ToString <> "" Then
                 '1.  Buscar la existencia del articulo hijo
                 Mysql.Clear()
                 Mysql.Selected(New TField("A", "Articulo_Factor_Unitario"))
@@ -83,7 +83,8 @@ Partial Public Class TPedido
             End If
             Return Existencia_Padre
         Catch ex As Exception
-            Return 0
+            _MsgError = ex.Message
+            Throw
         End Try
     End Function
 
