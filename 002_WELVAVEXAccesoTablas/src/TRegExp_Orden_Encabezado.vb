@@ -979,31 +979,28 @@ Public Class TRegExp_Orden_Encabezado
 		_EstatusNombre = ""
 		_Suc_NombreFact = ""
 		_Repartidor_Nombre = ""
-		' Now.ToOADate() returns days since 30 December 1899 as a Double, and FromSeconds reads
-		' that figure as seconds. So these spans are built from the clock at reset time, not set
-		' to zero. Example: an OLE date of 45000.5 becomes 45000.5 seconds, which is 12 hours, 30
-		' minutes and 0.5 seconds.
-		_Tiempo_Maximo_Orden = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Cambio_Orden = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Orden = TimeSpan.FromSeconds(Now.ToOADate())
+		' Each timer gets the current local time of day, so these spans are built from the clock at
+		' reset time, not set to zero.
+		_Tiempo_Maximo_Orden = Now.TimeOfDay
+		_Tiempo_Cambio_Orden = Now.TimeOfDay
+		_Tiempo_Orden = Now.TimeOfDay
 
-		' Same seconds-from-OLE-date conversion as the order spans above, and each call reads the
-		' clock again.
-		_Tiempo_Despacho = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Maximo_Despacho = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Cambio_Despacho = TimeSpan.FromSeconds(Now.ToOADate())
+		' Same time of day as the order spans above, and each call reads the clock again.
+		_Tiempo_Despacho = Now.TimeOfDay
+		_Tiempo_Maximo_Despacho = Now.TimeOfDay
+		_Tiempo_Cambio_Despacho = Now.TimeOfDay
 
 		' Same conversion as above for the billing spans.
-		_Tiempo_Factura = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Maximo_Factura = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Cambio_Factura = TimeSpan.FromSeconds(Now.ToOADate())
+		_Tiempo_Factura = Now.TimeOfDay
+		_Tiempo_Maximo_Factura = Now.TimeOfDay
+		_Tiempo_Cambio_Factura = Now.TimeOfDay
 
 		' Same conversion as above for the route, delay and estimate spans.
-		_Tiempo_Ruta = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Maximo_Ruta = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Cambio_Ruta = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Retraso = TimeSpan.FromSeconds(Now.ToOADate())
-		_Tiempo_Estimado = TimeSpan.FromSeconds(Now.ToOADate())
+		_Tiempo_Ruta = Now.TimeOfDay
+		_Tiempo_Maximo_Ruta = Now.TimeOfDay
+		_Tiempo_Cambio_Ruta = Now.TimeOfDay
+		_Tiempo_Retraso = Now.TimeOfDay
+		_Tiempo_Estimado = Now.TimeOfDay
 		' Tipo_Trancurrido is a Double and is reset to 0, unlike the TimeSpan fields above, which
 		' get clock-based values.
 		_Tipo_Trancurrido = 0
