@@ -88,7 +88,7 @@ Public Class TRegVariacion
 
     Sub Initialize()
         _Variacion = 0
-        _ArticuloId = 0
+        _ArticuloId = ""
         _Atributo_Id = 0
         _Atributo_Nombre = ""
         _Articulo_Nombre = ""
