@@ -238,6 +238,22 @@ Public Class InventarioConteoColasTests
         Assert.Equal(5, CInt(Assert.Single(vLista.Tables(0).Rows.Cast(Of Data.DataRow))("Id")))
     End Sub
 
+    ' Costing scan: the line of a foreign order is read with its article's tariff code as stored, leading zero and dots kept.
+    <Fact>
+    Public Sub CalculoScaneo_LeeLaPartidaArancelariaTalCual()
+        Dim vEmp = Empresa_Nueva()
+        Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Articulo_Nombre, Nauca_Id, Articulo_Cubicaje_Empaque, Articulo_Decimales) Values (@p0, 'E1', 'Queso', '0406.10.00', 0, 0)", vEmp)
+        Orden_Exterior(vEmp, 5, "AP", "E1", 10)
+        Escalar("Update Orden_Exterior_Detalle Set Detalle_Transito = 1, Detalle_Fecha = @p1, Detalle_Bulto = 0, Detalle_Cancelado = 0, Detalle_Desalmacenado = 0, " &
+                "Detalle_Sugerido = 0, Detalle_Bonifica = 0, Detalle_Factor_Unitario = 1, Detalle_Costo_Bruto = 0, Detalle_Porc_Descuento = 0, Detalle_Descuento = 0, " &
+                "Detalle_Porc_ProntoPago = 0, Detalle_ProntoPago = 0, Detalle_Costo_Neto = 0, Detalle_Porc_Impuesto = 0, Detalle_Impuesto = 0, Detalle_SubTotal_Bruto = 0, " &
+                "Detalle_SubTotal_Neto = 0, Detalle_Total = 0, Detalle_Estado = 'AP', Detalle_Costo_Neto_Dolar = 0, Detalle_Tipo_Cambio = 1, Detalle_Pedido_Esp = 0, " &
+                "Detalle_Cantidad_Fiscal = 0 Where Emp_Id = @p0", vEmp, Today)
+        Dim vLinea = New WCFInventario().Calculo_Scaneo(Token(), vEmp, 1, "E1", 5)
+        Assert.NotNull(vLinea)
+        Assert.Equal("0406.10.00", vLinea.Nauca_Id)
+    End Sub
+
     ' Foreign receipts: a receipt of an applied order, saved through the site with the order's costing, is applied:
     ' the warehouse's stock and the branch's cost take its 4 units at the costing's 20, the order counts them received
     ' and its transit goes down by them.
