@@ -538,6 +538,8 @@ Namespace WELVAVEX.Seguridad
                     If Qry.Data.Rows.Count > 0 Then
                         Throw New Exception("No se puede eliminar el Rol porque esta asociado a uno o más roles.")
                     End If
+                Else
+                    Throw New Exception(Qry.MSG_Error)
                 End If
 
                 Dim Qry2 As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
