@@ -209,10 +209,10 @@ Partial Public Class TSegUsuario
                                                         ' the count is saved as 2.
                                                         Intento = Reader.Item("Usuario_Intento") + 1
                                                         If ListParam.Col.Bloquear_Cuenta_Intentos_Fallidos Then
-                                                            ' The account is locked only when the new count
-                                                            ' equals the limit. On that path the count itself is
-                                                            ' not written by this method.
-                                                            If ListParam.Col.Cantidad_Intentos_Fallidos = Intento Then
+                                                            ' The account is locked when the new count reaches
+                                                            ' or passes the limit. On that path the count itself
+                                                            ' is not written by this method.
+                                                            If ListParam.Col.Cantidad_Intentos_Fallidos <= Intento Then
                                                                 BloqueoCuentaXIntenoFallido(ListParam.Col.Tiempo_Bloqueo)
                                                                 _Cols.Mensaje = "Ha excedido la cantidad máxima de intentos de logueo.  Su cuenta será bloqueada durante los siguientes " + ListParam.Col.Tiempo_Bloqueo.ToString + " minutos."
                                                                 Return True
@@ -298,7 +298,7 @@ Partial Public Class TSegUsuario
                                                         If ListParam.ListKey() Then
                                                             Intento = Reader.Item("Usuario_Intento") + 1
                                                             If ListParam.Col.Bloquear_Cuenta_Intentos_Fallidos Then
-                                                                If ListParam.Col.Cantidad_Intentos_Fallidos = Intento Then
+                                                                If ListParam.Col.Cantidad_Intentos_Fallidos <= Intento Then
                                                                     BloqueoCuentaXIntenoFallido(ListParam.Col.Tiempo_Bloqueo)
                                                                     _Cols.Mensaje = "Ha excedido la cantidad máxima de intentos de logueo.  Su cuenta será bloqueada durante los siguientes " + ListParam.Col.Tiempo_Bloqueo.ToString + " minutos."
                                                                     Return True
