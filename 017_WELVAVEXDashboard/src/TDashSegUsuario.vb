@@ -470,7 +470,7 @@ Public Class TDashSegUsuario
                                     Dim pIntentos As Integer = CInt(consultaLogin.Data.Rows(0).Item("Usuario_Intento") + 1)
 
                                     If ParamSeguridad.Col.Bloquear_Cuenta_Intentos_Fallidos = True Then
-                                        If ParamSeguridad.Col.Cantidad_Intentos_Fallidos = pIntentos Then
+                                        If ParamSeguridad.Col.Cantidad_Intentos_Fallidos <= pIntentos Then
                                             BloqueoCuentaXIntenoFallido(ParamSeguridad.Col.Tiempo_Bloqueo)
                                             _Cols.Mensaje = "Ha excedido la cantidad máxima de intentos de logueo.  Su cuenta será bloqueada durante los siguientes " + _
                                                                             ParamSeguridad.Col.Tiempo_Bloqueo.ToString + " minutos."
