@@ -102,6 +102,13 @@ Partial Public Class TSegUsuario
                     Return True
                 End If
 
+                ' The lock period has passed, so the account is unlocked and the failed-attempt
+                ' count starts again.
+                If _Cols.Cuenta_Bloqueada Then
+                    DesBloqueoCuentaXIntenoFallido()
+                    mConsulta.Data.Rows(0).Item("Usuario_Intento") = 0
+                End If
+
                 Dim mPw As String
                 mPw = mConsulta.Data.Rows(0)("Usuario_Password")
 

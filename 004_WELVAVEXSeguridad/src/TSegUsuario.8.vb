@@ -192,6 +192,9 @@ Partial Public Class TSegUsuario
                                                 _Cols.Mensaje = "Su Cuenta ha sido Bloqueada hasta " + Format(.Cuenta_Bloqueada_Hasta, "dd/MM/yyyy") + ". Comuníquese con el administrador del sistema."
                                                 Return True
                                             End If
+                                            ' A lock that has ended is lifted, and the failed
+                                            ' count below starts again from zero.
+                                            If .Cuenta_Bloqueada Then DesBloqueoCuentaXIntenoFallido()
 
                                             'Aquí validamos el Password ingresado con el password encriptado en la BD
                                             Dim pass As String
@@ -207,7 +210,7 @@ Partial Public Class TSegUsuario
                                                         ' of 2, Intento is 3 and the account is locked. With
                                                         ' a stored count of 1, the user is told 2 of 3 and
                                                         ' the count is saved as 2.
-                                                        Intento = Reader.Item("Usuario_Intento") + 1
+                                                        Intento = IIf(.Cuenta_Bloqueada, 0, Reader.Item("Usuario_Intento")) + 1
                                                         If ListParam.Col.Bloquear_Cuenta_Intentos_Fallidos Then
                                                             ' The account is locked when the new count reaches
                                                             ' or passes the limit. On that path the count itself
@@ -287,6 +290,7 @@ Partial Public Class TSegUsuario
                                                     _Cols.Mensaje = "Su Cuenta ha sido Bloqueada hasta " + Format(.Cuenta_Bloqueada_Hasta, "dd/MM/yyyy") + ". Comuníquese con el administrador del sistema."
                                                     Return True
                                                 End If
+                                                If .Cuenta_Bloqueada Then DesBloqueoCuentaXIntenoFallido()
                                                 Dim pass As String
                                                 pass = Reader.Item("Usuario_Password")
                                                 'Aquí validamos el Password ingresado con el password encriptado en la BD
@@ -296,7 +300,7 @@ Partial Public Class TSegUsuario
                                                         Dim Intento As Integer
                                                         ListParam = New Welvavex.Parametros.TParametrosSeguridad(_Transaccion.Conexion)
                                                         If ListParam.ListKey() Then
-                                                            Intento = Reader.Item("Usuario_Intento") + 1
+                                                            Intento = IIf(.Cuenta_Bloqueada, 0, Reader.Item("Usuario_Intento")) + 1
                                                             If ListParam.Col.Bloquear_Cuenta_Intentos_Fallidos Then
                                                                 If ListParam.Col.Cantidad_Intentos_Fallidos <= Intento Then
                                                                     BloqueoCuentaXIntenoFallido(ListParam.Col.Tiempo_Bloqueo)
