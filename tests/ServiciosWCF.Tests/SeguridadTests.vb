@@ -225,6 +225,32 @@ Public Class SeguridadTests
         Assert.Equal(usuario.Usuario_Id, bitacora.Single().Usuario_Id)
     End Sub
 
+    ' Lockout: a user whose stored failures already pass the limit (the limit was lowered) is
+    ' locked by the next wrong password.
+    <Fact>
+    Public Sub ClaveErrada_ConFallosSobreElLimite_BloqueaLaCuenta()
+        Dim llave = Token()
+        Dim usuario = UsuarioDelSitio(llave, "Clave6061a")
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim upd As New TUpdate(t.Conexion)
+        upd.Table = "Seg_Usuario"
+        upd.SetValue("Usuario_Intento", New TValue(5))
+        upd.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(usuario.Usuario_Id))
+        Assert.True(upd.Execute(), upd.MSG_Error)
+        t.Conexion.Close()
+        Dim parametros = New WCFSeguridad().Parametros_Seguridad_ListKey(llave)
+        Dim antes = parametros.Bloquear_Cuenta_Intentos_Fallidos
+        parametros.Bloquear_Cuenta_Intentos_Fallidos = True
+        Assert.Equal("", New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros))
+        Try
+            Assert.StartsWith("Ha excedido", New WCFSeguridad().Seg_Usuario_Login(1, usuario.Login, "Otra6061", 0).Mensaje)
+            Assert.StartsWith("Su Cuenta ha sido Bloqueada", New WCFSeguridad().Seg_Usuario_Login(1, usuario.Login, "Clave6061a", 0).Mensaje)
+        Finally
+            parametros.Bloquear_Cuenta_Intentos_Fallidos = antes
+            Call New WCFSeguridad().Parametros_Seguridad_Update(llave, parametros)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Agente_IngresaConSuClave_YUnaClaveErradaSeRechaza()
         Dim llave = Token()
