@@ -227,6 +227,22 @@ Public Class CatalogoMasTests
         Assert.Equal(21, New WCFCatalogo().ParametroSucursal_List(llave, Emp, 1).Dias_Vencimiento_Apartado)
         Assert.Equal(701501, New WCFCatalogoAux().Caja_ListKey(llave, Emp, 1, cajaId).SubDoc_Id)
     End Sub
+    ' Branch parameters saved after the dashboard stored its hours keep those hours.
+    <Fact>
+    Public Sub ParametrosDeSucursal_GuardarConservaLasHorasDelTablero()
+        Dim llave = Token()
+        Dim parametros = New WCFCatalogo().ParametroSucursal_List(llave, Emp, 1)
+        For Each texto In GetType(TRegParamSucursal).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetValue(parametros) Is Nothing)
+            texto.SetValue(parametros, "")
+        Next
+        parametros.Empresa = Emp
+        parametros.Sucursal = 1
+        parametros.Sucursal_Genera_FE = False
+        parametros.Hora_Apertura_Sucursal = #1/1/2024 7:30:00 AM#
+        Assert.Equal("", New WELVAVEX.ControlBussness.TCatalogo().ParametroSucursal_GuardarDashboardEstado(llave, parametros))
+        Assert.Equal("", New WCFCatalogo().ParametroSucursal_Save(llave, parametros))
+        Assert.Equal(#1/1/2024 7:30:00 AM#, New WCFCatalogo().ParametroSucursal_List(llave, Emp, 1).Hora_Apertura_Sucursal)
+    End Sub
     ' Authorizer log: the delete takes every entry of the company's authorizer.
     <Fact>
     Public Sub BitacoraDeAutorizador_SeBorraPorAutorizador()
