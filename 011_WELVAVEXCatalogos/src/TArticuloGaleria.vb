@@ -83,9 +83,9 @@ Public Class TArticuloGaleria
                 Dim _Modify As WELVAVEX.AccesoDatos.TUpdate
                 Dim qts As String()
 
-                ' Reads the table's current identity value as the new row's id. The renamed file
-                ' name and the update below depend on it.
-                Query.Selected(New WELVAVEX.AccesoDatos.TField("IDENT_CURRENT('Articulo_Galeria')"))
+                ' Reads the last identity value this session generated as the new row's id. The
+                ' renamed file name and the update below depend on it.
+                Query.Selected(New WELVAVEX.AccesoDatos.TField("@@IDENTITY"))
 
                 If Query.Open Then
                     _Cols.Id = CInt(Query.Data.Rows(0).Item(0))
@@ -516,8 +516,8 @@ Public Class TArticuloGaleria
                 _Modify.Into("Imagen_Fec_Actualizacion", New TValue(Now))
 
                 _Modify.From(New TFrom("Articulo_Galeria", True))
-                _Modify.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.NotIn, New TConjunto(pids))
-                _Modify.Where(New TField("Nombre"), OperadoresFiltros.[In], Nothing, _query)
+                _Modify.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.[In], New TConjunto(pids))
+                _Modify.Where(New TField("Nombre"), OperadoresFiltros.NotIn, Nothing, _query)
                 If Not _Modify.Execute Then
                     _MsgError = _Modify.MSG_Error
                     Return False
