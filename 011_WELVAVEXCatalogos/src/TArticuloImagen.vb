@@ -50,25 +50,33 @@ Public Class TArticuloImagen
 
                 Dim cmdSelect As New TQuery(_Transaccion.Conexion)
 
-                ' IDENT_CURRENT returns the last identity generated for the table. Imagen_Id
+                ' @@IDENTITY returns the last identity this connection generated. Imagen_Id
                 ' comes from here rather than from GetNext_Identity.
-                cmdSelect.Selected(New TField("IDENT_CURRENT('Articulo_Imagenes')"))
+                cmdSelect.Selected(New TField("@@IDENTITY"))
 
                 If cmdSelect.Open Then
 
                     ' _Cols.Imagen_Id is only replaced when this query opens.
                     _Cols.Imagen_Id = CLng(cmdSelect.Data.Rows(0).Item(0))
 
+                Else
+
+                    MENSAJES.Metodos.Save_Msg(Me, cmdSelect.MSG_Error, "Insert")
+
+                    _MsgError = cmdSelect.MSG_Error
+
+                    Return False
+
                 End If
 
-                ' Splits the file name on dots to insert the id before the extension. For
-                ' example, "foto.jpg" with Imagen_Id 42 becomes "foto--42.jpg". A name with no
-                ' dot keeps its original text.
-                Dim lPath As String() = _Cols.Path.Split(New Char() {"."})
+                ' Inserts the id before the file extension. For example, "foto.jpg" with
+                ' Imagen_Id 42 becomes "foto--42.jpg". A name with no extension keeps its
+                ' original text.
+                Dim lExtension As String = IO.Path.GetExtension(_Cols.Path)
 
-                If lPath.Length > 1 Then
+                If lExtension.Length > 0 Then
 
-                    _Cols.Path = String.Concat(lPath(0), "--", _Cols.Imagen_Id.ToString(), ".", lPath(1))
+                    _Cols.Path = String.Concat(_Cols.Path.Substring(0, _Cols.Path.Length - lExtension.Length), "--", _Cols.Imagen_Id.ToString(), lExtension)
 
                 End If
 
@@ -186,8 +194,8 @@ Public Class TArticuloImagen
 
             If cmdDelete.Execute Then
 
-                ' After a delete, another image of the article gets the principal flag. The
-                ' result of that step is what Remove returns.
+                ' After a delete, if no remaining image of the article is principal, another
+                ' one gets the flag. The result of that step is what Remove returns.
                 Return Establecer_Imagen_Principal()
 
             Else
@@ -397,6 +405,8 @@ Public Class TArticuloImagen
                 Else
                     Return False
                 End If
+            Else
+                Return False
             End If
 
 
@@ -830,7 +840,7 @@ Public Class TArticuloImagen
             ' Literal "NA" keeps the union's column count and types aligned with the image
             ' path of the first query.
             _Select2.Selected(New TValue("NA", "Imagen"))
-            _Select2.Selected(New TConcat("C", "Articulo_Id", "C", "Articulo_Nombre", "Nombre", "-"))
+            _Select2.Selected(New TConcat("C", "Articulo_Nombre", "C", "Articulo_Id", "Nombre", "-"))
             _Select2.Selected(New TField("D", "Articulo_Sugerencia", "Sugerencia"))
 
             _Select2.From(New TFrom("Articulo_Sugerido", "A", True))
@@ -942,8 +952,8 @@ Public Class TArticuloImagen
 
             cmdSelect1.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect1.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect1.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Now))
-            cmdSelect1.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Now))
+            cmdSelect1.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect1.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
             cmdSelect1.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect1.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect1.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
@@ -970,8 +980,8 @@ Public Class TArticuloImagen
 
             cmdSelect2.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect2.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect2.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Now))
-            cmdSelect2.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Now))
+            cmdSelect2.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect2.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
             cmdSelect2.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect2.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect2.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
@@ -1001,8 +1011,8 @@ Public Class TArticuloImagen
 
             cmdSelect3.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect3.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect3.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Now))
-            cmdSelect3.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Now))
+            cmdSelect3.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect3.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
             cmdSelect3.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect3.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect3.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
@@ -1057,7 +1067,8 @@ Public Class TArticuloImagen
 
     ''' <summary>
     ''' After a delete, gives the principal flag to the first image the query returns for the
-    ''' article. If the article has no images left, nothing is updated and it returns True.
+    ''' article when none of its remaining images is principal. If the article has no images
+    ''' left, or one is still principal, nothing is updated and it returns True.
     ''' </summary>
     Private Function Establecer_Imagen_Principal() As Boolean
         Try
@@ -1065,11 +1076,15 @@ Public Class TArticuloImagen
 
             Dim cmdQuery As New TQuery(_Transaccion.Conexion)
             cmdQuery.Selected(New TField("Imagen_Id"))
+            cmdQuery.Selected(New TField("Imagen_Principal"))
             cmdQuery.From(New TFrom("Articulo_Imagenes", True))
             cmdQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             cmdQuery.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If cmdQuery.Open Then
                 If cmdQuery.RowCount > 0 Then
+                    If cmdQuery.Data.Rows.Cast(Of DataRow)().Any(Function(r) Not IsDBNull(r("Imagen_Principal")) AndAlso CBool(r("Imagen_Principal"))) Then
+                        Return True
+                    End If
                     lPrincipal = cmdQuery.Data.Rows(0).Item("Imagen_Id")
                     Dim cmdUpdate As New TUpdate(_Transaccion.Conexion)
                     cmdUpdate.Table = "Articulo_Imagenes"
