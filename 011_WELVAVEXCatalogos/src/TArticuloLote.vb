@@ -38,7 +38,7 @@ Public Class TArticuloLote
                 .Into("Lote_Fecha_Vencimiento", New TValue(_Cols.Lote_Fecha_Vencimiento))
                 ' The timestamp comes from the application clock when the call is made, not from
                 ' the database.
-                .Into("Lote_Fec_Actualizacion", New TValue(Now))
+                .Into("Fecha_Actualizacion", New TValue(Now))
                 If .Execute Then
                     Return True
                 Else
@@ -429,14 +429,14 @@ Public Class TArticuloLote
     End Sub
 
     ''' <summary>
-    ''' Returns one more than the highest Id_Lote of the company, so numbering is per company. An
+    ''' Returns one more than the highest Consecutivo of the company, so numbering is per company. An
     ''' empty set gives DBNull and yields 1; a maximum of 41 yields 42. A failed Open also returns 1
     ''' without logging, and since there is no Try, exceptions reach the caller.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim ObjData As New TQuery(_Transaccion.Conexion)
         With ObjData
-            .Selected(New TMax(New TField("A", "Id_Lote"), "Maximo"))
+            .Selected(New TMax(New TField("A", "Consecutivo"), "Maximo"))
             .From(New TFrom("Articulo_Lote", "A", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             If .Open Then
