@@ -113,6 +113,7 @@ Public Class TArticuloPregFrecuentes
             ' both rows would share Nuevo_Orden and the lookup by order could find this row
             ' instead.
             row = ListKeyXOrden(Nuevo_Orden)
+            If _Eof Then Return False
             Dim CmdUP As New TUpdate(_Transaccion.Conexion)
             CmdUP.Table = "Articulo_PregFrecuentes"
             CmdUP.SetValue("PregFrec_Orden", New TValue(Nuevo_Orden))
@@ -148,6 +149,7 @@ Public Class TArticuloPregFrecuentes
             ' both rows would share Nuevo_Orden and the lookup by order could find this row
             ' instead.
             row = ListKeyXOrden(Nuevo_Orden)
+            If _Eof Then Return False
             Dim CmdUP As New TUpdate(_Transaccion.Conexion)
             CmdUP.Table = "Articulo_PregFrecuentes"
             CmdUP.SetValue("PregFrec_Orden", New TValue(Nuevo_Orden))
@@ -502,7 +504,9 @@ Public Class TArticuloPregFrecuentes
             ' the last case the old questions are already deleted.
             Return bProceso
         Catch ex As Exception
-            ' Exceptions here are neither logged nor stored in _MsgError.
+            ' Exceptions here are logged and stored in _MsgError.
+            MENSAJES.Metodos.Save_Msg(Me, ex.Message, "ArticuloPregFrecuentes_Guarda")
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
