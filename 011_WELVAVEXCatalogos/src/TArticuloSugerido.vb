@@ -71,6 +71,7 @@ Public Class TArticuloSugerido
 			MyStmt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 			MyStmt.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 			MyStmt.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
+			MyStmt.SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
 			If MyStmt.Execute Then
 				Return True
@@ -349,7 +350,9 @@ Public Class TArticuloSugerido
 	Public Function AgregarSugeridos(pData As DataTable) As Boolean
 		Try
 			'Eliminar todos los sugeridos
+			_MsgError = ""
 			EliminarSugeridos()
+			If _MsgError <> "" Then Return False
 
 			' With pData as Nothing, the delete has already run, so the product ends up with no
 			' suggestions.
@@ -406,9 +409,11 @@ Public Class TArticuloSugerido
 
 			If Not MyStmt.Execute Then
 				Metodos.Save_Msg(Me, MyStmt.MSG_Error, "EliminarSugeridos")
+				_MsgError = MyStmt.MSG_Error
 			End If
 		Catch ex As Exception
 			Metodos.Save_Msg(Me, ex.Message, ex.Source)
+			_MsgError = ex.Message
 		End Try
 	End Sub
 
