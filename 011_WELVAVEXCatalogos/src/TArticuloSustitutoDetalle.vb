@@ -137,7 +137,7 @@ Public Class TArticuloSustitutoDetalle
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("B", "Articulo_Id", "ID"))
             Qry.Selected(New TField("B", "Articulo_Nombre", "Nombre"))
-            Qry.Selected(New TField("B", "Sustituto_Tipo", "Tipo"))
+            Qry.Selected(New TField("A", "Sustituto_Tipo", "Tipo"))
 
             Qry.From(New TFrom("Articulo_Sustituto_Detalle", "A", True))
             Qry.From(New TFrom("Articulo_Info", "B", True))
@@ -271,6 +271,10 @@ Public Class TArticuloSustitutoDetalle
                 _MsgError = "El artículo ya se encuentra en la lista que corresponde al mismo tipo."
                 Return False
             End If
+        Else
+            Save_Msg(Me, Consulta.MSG_Error, "ValidarRegistro")
+            _MsgError = Consulta.MSG_Error
+            Return False
         End If
 
         Return True
