@@ -13,9 +13,8 @@ Partial Public Class TArticuloXBodega
                 If Not _Eof Then
                     Dim Q1 As New TQuery(_Transaccion.Conexion)
                     For Each renglon As DataRow In _Data.Tables(0).Rows
-                        ' A failure on one branch/warehouse row is logged and the loop continues.
-                        ' The method still returns True, with _MsgError holding the last row
-                        ' error.
+                        ' A failure on one branch/warehouse row is logged and ends the method
+                        ' with False, with the row error in _MsgError.
                         Try
                             Q1.Clear()
                             Q1.Selected(New TField("A", "Axb_Activo"))
@@ -35,18 +34,21 @@ Partial Public Class TArticuloXBodega
                             Else
                                 'Desde el metodo SAVE_MSG. Descripcion de la función en la cuál se produjo el error
                                 MENSAJES.Metodos.Save_Msg(Me, Q1.MSG_Error, "ObtenerLocalizacion")
+                                _MsgError = Q1.MSG_Error
+                                Return False
                             End If
 
                         Catch ex As Exception
                             'Desde el metodo SAVE_MSG. Descripcion de la función en la cuál se produjo el error
                             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
                             _MsgError = ex.Message
+                            Return False
                         End Try
                     Next
 
                 End If
             Else
-                ' Only a failure of ObtenerNiveles makes this method return False. An empty level
+                ' A failure of ObtenerNiveles also makes this method return False. An empty level
                 ' list (_Eof) returns True with nothing changed.
                 Throw New Exception(_MsgError)
             End If
@@ -232,10 +234,14 @@ Partial Public Class TArticuloXBodega
                 If Not U.Execute() Then
                     'Desde el metodo SAVE_MSG. Descripcion de la función en la cuál se produjo el error
                     MENSAJES.Metodos.Save_Msg(Me, U.MSG_Error, "ActualizarPosicionesArticulo")
+                    _MsgError = U.MSG_Error
+                    Return False
                 End If
             Else
                 'Desde el metodo SAVE_MSG. Descripcion de la función en la cuál se produjo el error
                 MENSAJES.Metodos.Save_Msg(Me, U.MSG_Error, "ActualizarPosicionesArticulo")
+                _MsgError = U.MSG_Error
+                Return False
             End If
 
             Return True
