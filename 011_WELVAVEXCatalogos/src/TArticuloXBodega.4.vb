@@ -305,7 +305,7 @@ Partial Public Class TArticuloXBodega
             oData.Where(New TField("AB", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
         End If
 
-        oData.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TField(pSuc_Id))
+        oData.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
 
         oData.Where(New TField("AB", "Bodega_id"), OperadoresFiltros.Igual, New TValue(pBod_id))
 
