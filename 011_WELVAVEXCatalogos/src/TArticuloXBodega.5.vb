@@ -244,6 +244,7 @@ Partial Public Class TArticuloXBodega
                                 ' insert.
                                 Insert.Clear()
                                 _Cols.Emp_Id = drSuc("Emp_Id")
+                                _Cols.Suc_Id = drSuc("Suc_Id")
                                 _Cols.Bodega_Id = drSuc("Bodega_Id")
                                 _Cols.Articulo_Id = ArticuloHijo.Col.Articulo_Id
 
