@@ -155,6 +155,7 @@ Partial Public Class TArticuloXBodega
                 Return False
             End If
         Catch ex As Exception
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
