@@ -168,7 +168,7 @@ Partial Public Class TArticuloXBodega
         End Try
     End Function
 
-    Private Function DeterminaValores_XML(ByVal pXml As String, ByRef pEmp_id As Integer, ByRef pSucursal As String, ByRef pBod_id As Integer, ByRef pProv_id As Integer, ByVal pDepto_Id As Integer, ByRef pCategoria_id As Integer, ByRef pSubcategoria_id As Integer, ByVal pMarca_Id As Integer, ByRef pCasa_id As Integer, ByRef pArticulo_id As String, ByRef pExistencia_desde As Long, ByRef pExistencia_hasta As Long, ByRef pOverFlow As Integer, ByRef pX_id As Integer, ByRef pY_id As Integer, ByRef pZ_id As Integer, ByRef pX_Nombre As String, ByRef pY_Nombre As String, ByRef pZ_Nombre As String) As Boolean
+    Private Function DeterminaValores_XML(ByVal pXml As String, ByRef pEmp_id As Integer, ByRef pSucursal As String, ByRef pBod_id As Integer, ByRef pProv_id As Integer, ByRef pDepto_Id As Integer, ByRef pCategoria_id As Integer, ByRef pSubcategoria_id As Integer, ByRef pMarca_Id As Integer, ByRef pCasa_id As Integer, ByRef pArticulo_id As String, ByRef pExistencia_desde As Long, ByRef pExistencia_hasta As Long, ByRef pOverFlow As Integer, ByRef pX_id As Integer, ByRef pY_id As Integer, ByRef pZ_id As Integer, ByRef pX_Nombre As String, ByRef pY_Nombre As String, ByRef pZ_Nombre As String) As Boolean
 
         Try
             Dim myxdoc As New XmlDocument
