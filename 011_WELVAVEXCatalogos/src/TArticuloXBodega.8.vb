@@ -49,8 +49,7 @@ Partial Public Class TArticuloXBodega
                 ' Rows are matched by company, branch and warehouse, then narrowed by the
                 ' position ids. The three patterns are: all three ids above zero; A1 and A2
                 ' above zero with A3 zero; or only A1 above zero. Any other mix, such as A1
-                ' zero with A2 set, adds no position filter. Then every row of that warehouse
-                ' matches.
+                ' zero with A2 set, adds no position filter, so no row is written.
                 If _Cols.AxB_Posicion_A1_id > 0 And _Cols.AxB_Posicion_A2_id > 0 And _Cols.AxB_Posicion_A3_id > 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_A1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_A1_id))
                     LUpdate.Where(New TField("AxB_Posicion_A2_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_A2_id))
@@ -62,6 +61,8 @@ Partial Public Class TArticuloXBodega
                 ElseIf _Cols.AxB_Posicion_A1_id > 0 And _Cols.AxB_Posicion_A2_id = 0 And _Cols.AxB_Posicion_A3_id = 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_A1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_A1_id))
 
+                Else
+                    Return True
                 End If
 
 
@@ -90,6 +91,8 @@ Partial Public Class TArticuloXBodega
                 ElseIf _Cols.AxB_Posicion_A1_id > 0 And _Cols.AxB_Posicion_A2_id = 0 And _Cols.AxB_Posicion_A3_id = 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_A1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_A1_id))
 
+                Else
+                    Return True
                 End If
 
             End If
@@ -145,8 +148,8 @@ Partial Public Class TArticuloXBodega
                 LUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 LUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 LUpdate.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
-                ' Same three id patterns as the primary position. Other combinations filter
-                ' only by company, branch and warehouse.
+                ' Same three id patterns as the primary position. Other combinations write
+                ' no row.
                 If _Cols.AxB_Posicion_B1_id > 0 And _Cols.AxB_Posicion_B2_id > 0 And _Cols.AxB_Posicion_B3_id > 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_B1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_B1_id))
                     LUpdate.Where(New TField("AxB_Posicion_B2_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_B2_id))
@@ -158,6 +161,8 @@ Partial Public Class TArticuloXBodega
                 ElseIf _Cols.AxB_Posicion_B1_id > 0 And _Cols.AxB_Posicion_B2_id = 0 And _Cols.AxB_Posicion_B3_id = 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_B1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_B1_id))
 
+                Else
+                    Return True
                 End If
 
 
@@ -240,9 +245,10 @@ Partial Public Class TArticuloXBodega
 
 
         Catch ex As Exception
-            ' Exceptions are swallowed without setting _MsgError. A False result therefore
-            ' does not tell a missing item apart from a failed lookup.
-            Return False
+            ' Exceptions are passed on to the caller after setting _MsgError, so a thrown
+            ' lookup failure is not reported as a missing item.
+            _MsgError = ex.Message
+            Throw
         End Try
 
     End Function
