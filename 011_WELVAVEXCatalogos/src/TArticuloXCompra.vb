@@ -445,6 +445,7 @@ Public Class TArticuloXCompra
             _Politica = 0
             _Min = 0
             _Max = 0
+            _CantMin = 0
             _ActualizarPolitica = False
             _ActualizarMinimo = False
             _ActualizarMaximo = False
@@ -533,10 +534,14 @@ Public Class TArticuloXCompra
                         vUpd.Where(New TField("Suc_Id"), OperadoresFiltros._igual, New TValue(DR("Suc")))
                         vUpd.Where(New TField("Bodega_Id"), OperadoresFiltros._igual, New TValue(DR("Bod")))
                         vUpd.Where(New TField("Articulo_Id"), OperadoresFiltros._igual, New TValue(DR("Art")))
-                        vUpd.Execute()
+                        If Not vUpd.Execute() Then
+                            Me._MsgError = vUpd.MSG_Error
+                            Return False
+                        End If
                     Next
                     ' The process log stores the raw XML with the module, menu and user. It is
-                    ' written whenever the selection opened, including when it matched zero rows.
+                    ' written once every row update succeeded, including when the selection matched
+                    ' zero rows.
                     Dim mBP As New TBitacoraProceso(Me._Transaccion.Conexion)
                     mBP.Col.Modulo_Id = pDatos.Rows(0)("Modulo_Id")
                     mBP.Col.Menu_Id = pDatos.Rows(0)("Menu_Id")
@@ -778,8 +783,8 @@ Public Class TArticuloXCompra
                 Select Case Col.Name
                     Case "Empresa"
                         ' Values convert implicitly to the field type. A conversion error or a
-                        ' malformed document ends parsing silently: fields read so far keep their
-                        ' values and the rest stay as reset.
+                        ' malformed document is passed on to the caller, which then updates
+                        ' nothing.
                         _Empresa = vAtt.Item(0).Value
                     Case "Sucursales"
                         _Sucursales = vAtt.Item(0).Value
@@ -818,6 +823,7 @@ Public Class TArticuloXCompra
                 End Select
             Next
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ''' <summary>
