@@ -77,10 +77,12 @@ Partial Public Class TArticuloXProveedor
                 End If
             End If
         Catch ex As Exception
-            ' Only an exception yields 1. When the open fails or no row matches, control reaches
+            ' An exception is logged and yields 0. When the open fails or no row matches, control reaches
             ' the end of the function and the Double default of 0 is returned, so callers cannot
             ' treat 0 as a valid factor.
-            Return 1
+            MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return 0
         End Try
     End Function
     ''' <summary>
