@@ -272,6 +272,7 @@ Partial Public Class TArticuloXProveedor
 
             If Not Q1.Execute Then
                 Save_Msg(Me, Q1.MSG_Error, "EjecutarAsocia_Articulo")
+                Throw New Exception(Q1.MSG_Error)
             End If
             'Salvar Descuentos
             If Not Salvar_Descuentos() Then
