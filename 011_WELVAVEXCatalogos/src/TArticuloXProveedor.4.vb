@@ -43,6 +43,7 @@ Partial Public Class TArticuloXProveedor
           ' ------------------------------------------------------
           ' Verifica que el articulo ya esta asociado al proveedor
           ' ------------------------------------------------------
+          _MsgError = ""
           If Verificar_Articulo_Asociado_Prov(r("Articulo")) Then
             ' ------------------
             ' Actualiza asociado
@@ -60,6 +61,10 @@ Partial Public Class TArticuloXProveedor
                 lintArtsActualizados += 1
               End If
             End If
+          ElseIf _MsgError <> "" Then
+            ldrNewRow = ldtMessages.NewRow
+            ldrNewRow("Mensaje") = "Error: El artículo " & r("Articulo") & " no fue asociado. " & _MsgError
+            ldtMessages.Rows.Add(ldrNewRow)
           Else
             ' -------------------
             ' Asocia nuevo
@@ -189,8 +194,7 @@ Partial Public Class TArticuloXProveedor
       ' Elimina descuentos proveedor
       ' ---------------------------
       If Not Eliminar_Descuentos_Proveedor(_Cols.Prov_Id) Then
-        Call Metodos.Save_Msg(Me, ldltDelete.MSG_Error, "Eliminar_Articulo_Proveedor")
-        _MsgError = ldltDelete.MSG_Error
+        Call Metodos.Save_Msg(Me, _MsgError, "Eliminar_Articulo_Proveedor")
         Return False
       End If
 
@@ -338,9 +342,11 @@ Partial Public Class TArticuloXProveedor
       End With
 
       If lqry.Open Then
-        ' If the query fails to open, this returns False. The caller then tries to associate the
-        ' article as new.
+        ' If the query fails to open, this returns False and leaves the query error in
+        ' _MsgError, so the caller reports it instead of associating the article as new.
         Verificar_Articulo_Asociado_Prov = (lqry.RowCount > 0)
+      Else
+        _MsgError = lqry.MSG_Error
       End If
     Catch ex As Exception
       _MsgError = ex.Message
@@ -426,6 +432,9 @@ Partial Public Class TArticuloXProveedor
 
               If .Execute Then
                 .Clear
+              Else
+                _MsgError = .MSG_Error
+                Return False
               End If
             End With
           Next
