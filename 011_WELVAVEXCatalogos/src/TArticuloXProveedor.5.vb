@@ -18,8 +18,8 @@ Partial Public Class TArticuloXProveedor
             locQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
             locQry.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
             If locQry.Open() Then
-                ' Returns True also when the supplier is in no branch; only an exception makes
-                ' this function return False.
+                ' Returns True also when the supplier is in no branch; a failed lookup or insert,
+                ' or an exception, makes this function return False.
                 If locQry.RowCount > 0 Then
                     For Each locDr As DataRow In locQry.Data.Rows
                         'La Inserta en cada agencia que tenga al proveedor
@@ -42,9 +42,15 @@ Partial Public Class TArticuloXProveedor
                             ' The same builder serves every branch, so it is cleared after each
                             ' successful run before the next branch adds its values.
                             locManInsert.Clear()
+                        Else
+                            _MsgError = locManInsert.MSG_Error
+                            Return False
                         End If
                     Next
                 End If
+            Else
+                _MsgError = locQry.MSG_Error
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -143,11 +149,12 @@ Partial Public Class TArticuloXProveedor
                                                     ' _MsgError keeps only the last error, and False is
                                                     ' returned at the end.
                                                     locRet = False
+                                                    locManInsert.Clear()
                                                 End If
                                             End If
                                         Else
                                             '------ El detalle existe en la agencia y se verifica si tengo que actualizarlo ---
-                                            If locDrD("Porcentaje") <> locPorcentaje Then
+                                            If locDrD("Porcentaje") <> locPorcentaje OrElse locDrD("Porcentaje") > 0 Then
                                                 If locDrD("Porcentaje") > 0 Then
                                                     CType(locManUpdate, TModify).Table = "Articulo_Prov_Agencia_Descuento"
                                                     locManUpdate.SetValue("Detalle_Porcentaje", New TValue(locDrD("Porcentaje")))
@@ -164,6 +171,7 @@ Partial Public Class TArticuloXProveedor
                                                     Else
                                                         _MsgError = locManUpdate.MSG_Error
                                                         locRet = False
+                                                        locManUpdate.Clear()
                                                     End If
                                                 Else
                                                     ' As in the central save, a percentage of zero or
@@ -179,6 +187,7 @@ Partial Public Class TArticuloXProveedor
                                                     Else
                                                         _MsgError = locManDelete.MSG_Error
                                                         locRet = False
+                                                        locManDelete.Clear()
                                                     End If
                                                 End If
                                             End If
