@@ -135,8 +135,7 @@ Partial Public Class TArticuloXProveedor
                             Return False
                         End If
                     Else
-                        Save_Msg(Me, _Sql.MSG_Error, "Eliminar_Proveedores_Excluidos")
-                        _MsgError = _Sql.MSG_Error
+                        Save_Msg(Me, _MsgError, "Eliminar_Proveedores_Excluidos")
                         Return False
                     End If
                 Else
@@ -200,6 +199,9 @@ Partial Public Class TArticuloXProveedor
                 Return False
             End If
         Catch ex As Exception
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
         End Try
     End Function
 
@@ -237,6 +239,20 @@ Partial Public Class TArticuloXProveedor
                     _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
 
                     If _Sql.Execute Then
+                        '-----------------------------------------------------------------------------
+                        'ELIMINANDO LA ASOCIACION ARTICULO - PROVEEDOR - DESCUENTO
+                        '-----------------------------------------------------------------------------
+                        _Sql.Clear()
+                        _Sql.Table = "Articulo_Prov_Descuento"
+                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
+                        _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                        If Not _Sql.Execute Then
+                            Save_Msg(Me, _Sql.MSG_Error, "Eliminar_Articulos_Excluidos")
+                            _MsgError = _Sql.MSG_Error
+                            Return False
+                        End If
+
                         '-----------------------------------------------------------------------------
                         'ELIMINANDO LA ASOCIACION ARTICULO - NIVEL - PROVEEDOR - AGENCIA
                         '-----------------------------------------------------------------------------
@@ -276,6 +292,10 @@ Partial Public Class TArticuloXProveedor
                         _MsgError = _Sql.MSG_Error
                         Return False
                     End If
+                Else
+                    Save_Msg(Me, _Sql.MSG_Error, "Eliminar_Articulos_Excluidos")
+                    _MsgError = _Sql.MSG_Error
+                    Return False
                 End If
             Next
 
