@@ -242,10 +242,10 @@ Partial Public Class TArticuloXProveedor
                     End If
                 End If
             End With
-            Dim oq2 As New TQuery(_Transaccion.Conexion)
             ' pDt needs an "ID" column, such as the "Id" table from Obtener_Agencias; DataRow
             ' lookups by column name ignore case.
             For Each dr2 As DataRow In pDt.Rows
+                Dim oq2 As New TQuery(_Transaccion.Conexion)
                 With oq2
                     .Selected(New TField("Detalle_Porcentaje"))
                     .From(New TFrom("Articulo_Prov_Agencia_Descuento", True))
