@@ -443,6 +443,8 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                         _Qry.Data.TableName = "ErroresInconsistencias"
                         _Data.Tables.Add(_Qry.Data)
                     End If
+                Else
+                    Throw New Exception(.MSG_Error)
                 End If
             End With
 
@@ -470,13 +472,16 @@ Finalizar:
 
         Catch ex As Exception
 
+            Try
             Using _Cnx = New SqlConnection(_Transaccion.Conexion.StringDeConexion)
-                ' This drop has no handler of its own. If it throws, that exception leaves the
-                ' method, and the message below is not saved.
+                ' A failure of this drop is ignored, so the message below is still saved
+                ' and False is returned.
                 Dim _cmd_Delete As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" & _TablaTemp_Art & "') Begin Drop Table " & _TablaTemp_Art & " End If Exists(Select 1 From sys.objects Where Name = '" & _TablaTempSuc & "') Begin Drop Table " & _TablaTempSuc & " End If Exists(Select 1 From sys.objects Where Name = '" & _TablaTempAxB & "') Begin Drop Table " & _TablaTempAxB & " End ", _Cnx)
                 _cmd_Delete.Connection.Open()
                 _cmd_Delete.ExecuteNonQuery()
             End Using
+            Catch
+            End Try
 
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Verifica_Articulos_Ajuste_Costos")
             Me._MsgError = ex.Message
