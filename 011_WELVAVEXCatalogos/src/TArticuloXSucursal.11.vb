@@ -14,7 +14,7 @@ Partial Public Class TArticuloXSucursal
 
         Try
             'Tabla temporal que va guardar los productos de la sucursal
-            Dim _Join_suc As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaSuc, "B", True)
+            Dim _Join_suc As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaSuc, "B", True)
             With _Join_suc
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -43,9 +43,9 @@ Partial Public Class TArticuloXSucursal
                 .From(_Join_art_Axb)
                 ' The GROUP BY clause rides inside the literal text of the comparison value, so
                 ' this must stay the last condition added. Articles with no match in pTabla have a
-                ' null MsgError, and SQL's <> is never true for null, so those articles are left
+                ' null MsgError, and SQL's = is never true for null, so those articles are left
                 ' out.
-                .Where(New TField("C", "MsgError"), OperadoresFiltros.Diferente, New TField("'' Group by A.Emp_Id, A.Articulo_Id"))
+                .Where(New TField("C", "MsgError"), OperadoresFiltros.Igual, New TField("'' Group by A.Emp_Id, A.Articulo_Id"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -62,7 +62,7 @@ Partial Public Class TArticuloXSucursal
                 ' This pass joins on Articulo_Codigo_Hijo, so stock is recorded under the
                 ' warehouse article and matched to import rows that name it as a child code.
                 .From(_Join_art_Axb_Padre)
-                .Where(New TField("C", "MsgError"), OperadoresFiltros.Diferente, New TValue(""))
+                .Where(New TField("C", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
                 ' The GROUP BY text is appended after the second condition, so any new condition
                 ' has to be added before this one.
                 .Where(New TField("C", "Articulo_Codigo_Hijo"), OperadoresFiltros.Diferente, New TField("'' Group by A.Emp_Id, A.Articulo_Id"))
