@@ -59,10 +59,8 @@ Partial Public Class TArticuloXSucursal
                 .SetValue("Porc_Impuesto", New TField("IMP", "Impuesto_Porcentaje"))
                 .From(New TFrom(pTablaTemporal, "TMP", True))
                 .From(_Join_Temp)
-                ' Porc_Impuesto is written only for rows whose Valor1 is nonzero. Rows with Valor1
-                ' = 0 keep whatever Porc_Impuesto they already had, and the margin step still
-                ' reads that value.
-                .Where(New TField("TMP", "Valor1"), OperadoresFiltros.Distinto, New TValue(0))
+                ' Porc_Impuesto is written for every row, because the price steps for prices 1 to 6
+                ' and the margin step all read that value.
                 If Not .Execute() Then Throw New Exception(.MSG_Error)
             End With
 
@@ -111,6 +109,7 @@ Partial Public Class TArticuloXSucursal
 
                 .From(New TFrom("Articulo_x_Sucursal", "AXS", True))
                 .From(_Join_Imp_Art_2)
+                .Where(New TField("TMP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -153,6 +152,7 @@ Partial Public Class TArticuloXSucursal
 
                 .From(New TFrom("Articulo_x_Sucursal", "AXS", True))
                 .From(_Join_Imp_Art_2)
+                .Where(New TField("TMP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -246,6 +246,7 @@ Partial Public Class TArticuloXSucursal
 
                 .From(New TFrom("Articulo_x_Sucursal", "AXS", True))
                 .From(_Join_TempAux)
+                .Where(New TField("TMPAux", "Articulo_Hijo"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
 
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
