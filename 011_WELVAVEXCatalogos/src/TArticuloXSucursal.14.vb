@@ -57,19 +57,19 @@ Partial Public Class TArticuloXSucursal
             End With
 
             ' Agregar a la consulta para el calculo del margen.
-            Dim oExpM1 As New TExpOperation(New TField("AXS", "AxS_Precio1"), OperacionExp.Division, New TValue(100))
-            Dim oExpM2 As New TExpOperation(New TField("AXS", "AxS_Precio2"), OperacionExp.Division, New TValue(100))
-            Dim oExpM3 As New TExpOperation(New TField("AXS", "AxS_Precio3"), OperacionExp.Division, New TValue(100))
-            Dim oExpM4 As New TExpOperation(New TField("AXS", "AxS_Precio4"), OperacionExp.Division, New TValue(100))
-            Dim oExpM5 As New TExpOperation(New TField("AXS", "AxS_Precio5"), OperacionExp.Division, New TValue(100))
-            Dim oExpM6 As New TExpOperation(New TField("AXS", "AxS_Precio6"), OperacionExp.Division, New TValue(100))
+            Dim oExpM1 As New TExpOperation(New TField("AXS", "AxS_Precio1"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM2 As New TExpOperation(New TField("AXS", "AxS_Precio2"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM3 As New TExpOperation(New TField("AXS", "AxS_Precio3"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM4 As New TExpOperation(New TField("AXS", "AxS_Precio4"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM5 As New TExpOperation(New TField("AXS", "AxS_Precio5"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM6 As New TExpOperation(New TField("AXS", "AxS_Precio6"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
 
-            Dim oExp1 As New TExpOperation(oExpM1, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
-            Dim oExp2 As New TExpOperation(oExpM2, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
-            Dim oExp3 As New TExpOperation(oExpM3, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
-            Dim oExp4 As New TExpOperation(oExpM4, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
-            Dim oExp5 As New TExpOperation(oExpM5, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
-            Dim oExp6 As New TExpOperation(oExpM6, OperacionExp.Resta, New TField("AXS", "AxS_Costo_Actual"))
+            Dim oExp1 As New TExpOperation(oExpM1, OperacionExp.Resta, New TValue(1))
+            Dim oExp2 As New TExpOperation(oExpM2, OperacionExp.Resta, New TValue(1))
+            Dim oExp3 As New TExpOperation(oExpM3, OperacionExp.Resta, New TValue(1))
+            Dim oExp4 As New TExpOperation(oExpM4, OperacionExp.Resta, New TValue(1))
+            Dim oExp5 As New TExpOperation(oExpM5, OperacionExp.Resta, New TValue(1))
+            Dim oExp6 As New TExpOperation(oExpM6, OperacionExp.Resta, New TValue(1))
 
             Dim oOp1 As New TExpOperation(New TRound(oExp1, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
             Dim oOp2 As New TExpOperation(New TRound(oExp2, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
