@@ -353,6 +353,8 @@ Partial Public Class TArticuloXSucursal
                         End Try
                     Next
                 End If
+            Else
+                Return False
             End If
 
             Return True
