@@ -143,13 +143,12 @@ Partial Public Class TArticuloXSucursal
                 cmd.Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 cmd.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(pSucursales))
 
-                ' The product list is applied to AXS as well as to A. Without a list, AXS is tied
-                ' to A by Articulo_Id instead.
+                ' The product list is applied to AXS as well as to A. AXS is always tied to A by
+                ' Articulo_Id.
                 If Param.Articulos <> "Todos" Then
                     cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.In_, New TConjuntoString(Param.Articulos))
-                Else
-                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 End If
+                cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Else
                 Dim JoinProv As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "Articulo_X_Proveedor", "C", True)
@@ -187,9 +186,8 @@ Partial Public Class TArticuloXSucursal
 
                 If Param.Articulos <> "Todos" Then
                     cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.In_, New TConjuntoString(Param.Articulos))
-                Else
-                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 End If
+                cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End If
 
             ' The command is cleared only after a successful run. On failure it keeps its state
