@@ -71,7 +71,7 @@ Partial Public Class TArticuloXSucursal
             Dim pConsulta_Principal As TQuery = Obtener_Consulta_Principal(pFecha_Act_UC)
 
             ' If the main query is Nothing or the insert reports False, no formula runs and no log
-            ' is written. The table is still dropped and the function returns True.
+            ' is written: the outer Catch drops the table and the function returns False.
             If IsNothing(pConsulta_Principal) = False Then
                 If Insertar_Datos_Consulta_Principal(pTablaTemp, pConsulta_Principal) Then
 
@@ -98,7 +98,11 @@ Partial Public Class TArticuloXSucursal
                     If Insertar_Bitacora_Cambio_Precios(pXml, pUsuario_Id, pTablaTemp) = False Then
                         Throw New Exception(MyBase._MsgError)
                     End If
+                Else
+                    Throw New Exception(MyBase._MsgError)
                 End If
+            Else
+                Throw New Exception(MyBase._MsgError)
             End If
 
             ' The existence check lets the drop run safely on every path.
@@ -324,7 +328,7 @@ Partial Public Class TArticuloXSucursal
         Qy.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.filDiferente, New TValue(Param.EsCedi))
         Qy.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel1_Id"))
         Qy.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel2_Id"))
-        Qy.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.filDiferente, New TField("D", "Nivel3_Id"))
+        Qy.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel3_Id"))
 
         Qy.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Asc)
         Qy.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Asc)
