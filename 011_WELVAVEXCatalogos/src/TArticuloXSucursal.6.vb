@@ -147,17 +147,17 @@ Partial Public Class TArticuloXSucursal
 
             If Query.Open Then
                 If Query.RowCount > 0 Then
-                    ' 0 is also returned when there is no principal supplier or when the query
-                    ' fails.
+                    ' 0 is returned when there is no principal supplier. A failed query throws,
+                    ' so the load that called this fails instead of storing 0.
                     Return CInt(Query.Data.Rows(0)("CodProv"))
                 Else
                     Return 0
                 End If
             Else
-                Return 0
+                Throw New Exception(Query.MSG_Error)
             End If
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
