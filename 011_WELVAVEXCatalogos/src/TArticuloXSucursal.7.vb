@@ -95,14 +95,20 @@ Partial Public Class TArticuloXSucursal
                         If _Cols.Costo_Actual > 0 Then
                             ' The margin is worked out from the net price over current cost.
                             ' Example: price 125 and cost 100 give (1.25 - 1) * 100 = 25. When
-                            ' cost is zero or less, margins are left as _Cols already holds
-                            ' them.
+                            ' cost is zero or less, the row's stored margins are kept.
                             _Cols.Margen1 = ((_Cols.Precio1 / _Cols.Costo_Actual) - 1) * 100
                             _Cols.Margen2 = ((_Cols.Precio2 / _Cols.Costo_Actual) - 1) * 100
                             _Cols.Margen3 = ((_Cols.Precio3 / _Cols.Costo_Actual) - 1) * 100
                             _Cols.Margen4 = ((_Cols.Precio4 / _Cols.Costo_Actual) - 1) * 100
                             _Cols.Margen5 = ((_Cols.Precio5 / _Cols.Costo_Actual) - 1) * 100
                             _Cols.Margen6 = ((_Cols.Precio6 / _Cols.Costo_Actual) - 1) * 100
+                        Else
+                            _Cols.Margen1 = fReg("Margen1")
+                            _Cols.Margen2 = fReg("Margen2")
+                            _Cols.Margen3 = fReg("Margen3")
+                            _Cols.Margen4 = fReg("Margen4")
+                            _Cols.Margen5 = fReg("Margen5")
+                            _Cols.Margen6 = fReg("Margen6")
                         End If
                     Case 1 ' FIFO
                         If _Cols.Costo_Actual > 0 Then
@@ -118,12 +124,12 @@ Partial Public Class TArticuloXSucursal
                             ' Price is cost plus margin percent, rounded to 2 decimals and
                             ' then passed through the rounding table. Example: cost 80 and
                             ' margin 25 give 80 + 20 = 100.00 before Redondear.
-                            _Cols.Precio1 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen1) / 100, 2), pRedondeos)
-                            _Cols.Precio2 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen2) / 100, 2), pRedondeos)
-                            _Cols.Precio3 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen3) / 100, 2), pRedondeos)
-                            _Cols.Precio4 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen4) / 100, 2), pRedondeos)
-                            _Cols.Precio5 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen5) / 100, 2), pRedondeos)
-                            _Cols.Precio6 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen6) / 100, 2), pRedondeos)
+                            _Cols.Precio1 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen1) / 100, 2), pRedondeos)
+                            _Cols.Precio2 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen2) / 100, 2), pRedondeos)
+                            _Cols.Precio3 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen3) / 100, 2), pRedondeos)
+                            _Cols.Precio4 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen4) / 100, 2), pRedondeos)
+                            _Cols.Precio5 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen5) / 100, 2), pRedondeos)
+                            _Cols.Precio6 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen6) / 100, 2), pRedondeos)
                         End If
                     Case 2 ' LIFO
                         If _Cols.Costo_Actual > 0 Then
