@@ -62,11 +62,11 @@ Public Class TAseguradora
             If Query.Execute Then
 
 
-                ' The new key comes from the table's identity, read back with IDENT_CURRENT. It
-                ' must be in _Cols.Id before the manual policy is created, because that policy is
-                ' linked through Aseguradora_Id.
+                ' The new key comes from the table's identity, read back with @@IDENTITY for this
+                ' session. It must be in _Cols.Id before the manual policy is created, because that
+                ' policy is linked through Aseguradora_Id.
                 Dim Sel As New TQuery(_Transaccion.Conexion)
-                Sel.Selected(New TField("IDENT_CURRENT('Aseguradora')"))
+                Sel.Selected(New TField("@@IDENTITY"))
                 If Sel.Open Then
                     _Cols.Id = CInt(Sel.Data.Rows(0).Item(0))
                 End If
@@ -74,7 +74,7 @@ Public Class TAseguradora
                 ' An insurer that lets users type a policy that does not exist gets a default
                 ' "Póliza Manual" (number "0") straight away.
                 If _Cols.Digita_Poliza_No_Existe Then
-                    Insertar_Poliza_Referencia_NoExiste()
+                    If Not Insertar_Poliza_Referencia_NoExiste() Then Throw New Exception(_MsgError)
                 End If
 
                 Return True
@@ -128,7 +128,7 @@ Public Class TAseguradora
                 ' there yet. Turning it off leaves any existing manual policy in place.
                 If _Cols.Digita_Poliza_No_Existe Then
                     If Not Existe_Poliza_Referencia_NoExiste() Then
-                        Insertar_Poliza_Referencia_NoExiste()
+                        If Not Insertar_Poliza_Referencia_NoExiste() Then Throw New Exception(_MsgError)
                     End If
                 End If
 
@@ -362,11 +362,11 @@ Public Class TAseguradora
                         Diagnostico.Col.Emp_Id = _Cols.Emp_Id
                         ' Emp_Id is set before Remove and stays set for every Insert in the loop.
                         ' Only the code and name change on each pass.
-                        Diagnostico.Remove()
+                        If Not Diagnostico.Remove() Then Throw New Exception(Diagnostico.MSG_Error)
                         For Each Diag As WSFicohsa.clDetDiagnostico In Diagnosticos(0).diagnostico
                             Diagnostico.Col.Diagnostico_Id = Diag.codDiagnos
                             Diagnostico.Col.Diagnostico_Nombre = Diag.txtDiagnos
-                            Diagnostico.Insert()
+                            If Not Diagnostico.Insert() Then Throw New Exception(Diagnostico.MSG_Error)
                         Next
                     End If
                 End If
@@ -467,11 +467,13 @@ Public Class TAseguradora
             Dim Poliza As New TAseguradoraPoliza(_Transaccion.Conexion)
             Poliza.Col.Aseguradora_Id = _Cols.Id
             Poliza.Col.Numero = "0"
-            Return Poliza.Existe_Numero
+            ' Existe_Numero answers False on a failed query too; only its message tells them apart.
+            Existe_Poliza_Referencia_NoExiste = Poliza.Existe_Numero
+            If Poliza.MSG_Error <> "" Then Throw New Exception(Poliza.MSG_Error)
 
         Catch ex As Exception
 
-
+            Throw
         End Try
     End Function
 
