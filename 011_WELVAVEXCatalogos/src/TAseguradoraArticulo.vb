@@ -53,8 +53,11 @@ Public Class TAseguradoraArticulo
         Try
             Dim Modif As New TUpdate(_Transaccion.Conexion)
             Modif.Table = "Aseguradora_Articulo"
-            ' Only the update date is written. Changes to the discount or ids in Col are not
-            ' saved by this call. The row is matched by Col.Id alone.
+            ' The ids, the discount and the update date from Col are written. The row is
+            ' matched by Col.Id alone.
+            Modif.SetValue("Aseguradora_Id", New TValue(_Cols.Aseguradora_Id))
+            Modif.SetValue("Articulo_Id", New TValue(_Cols.Articulo_Id))
+            Modif.SetValue("Aseguradora_Articulo_Descuento", New TValue(_Cols.Articulo_Descuento))
             Modif.SetValue("ArticuloAseg_Fec_Actualizacion", New TValue(Now))
             Modif.Where(New TField("Aseguradora_Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Modif.Execute Then
