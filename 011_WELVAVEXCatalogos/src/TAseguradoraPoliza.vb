@@ -56,10 +56,10 @@ Public Class TAseguradoraPoliza
 
             If _Insert.Execute() Then
                 _Query = New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT returns the last identity generated for this table by any session
-                ' or scope, not only by the insert above. If this query fails to open, _Cols.Id
+                ' @@IDENTITY returns the last identity generated on this connection's session by
+                ' the insert above. If this query fails to open, _Cols.Id
                 ' keeps its previous value and Insert still returns True.
-                _Query.Selected(New TField("IDENT_CURRENT('Aseguradora_Poliza')"))
+                _Query.Selected(New TField("@@IDENTITY"))
                 If _Query.Open Then
                     _Cols.Id = _Query.Data.Rows(0)(0)
                 End If
@@ -464,6 +464,7 @@ Public Class TAseguradoraPoliza
             _Query.Where(New TField("Poliza_Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If _Query.Open() Then
+                _MsgError = ""
                 Return _Query.RowCount > 0
             Else
                 Throw New Exception(_Query.MSG_Error)
