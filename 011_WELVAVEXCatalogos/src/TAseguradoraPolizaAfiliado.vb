@@ -43,7 +43,7 @@ Public Class TAseguradoraPolizaAfiliado
                 ' Reads the identity back so that _Cols.Id can be used by Modify and Remove right
                 ' after Insert. If this read fails, Insert still returns True and Id keeps its
                 ' previous value.
-                vmdl.Selected(New TField("IDENT_CURRENT('Aseguradora_Poliza_Afiliado')"))
+                vmdl.Selected(New TField("@@IDENTITY"))
                 If vmdl.Open Then
                     _Cols.Id = CType(vmdl.Data.Rows(0).Item(0), Integer)
                 End If
