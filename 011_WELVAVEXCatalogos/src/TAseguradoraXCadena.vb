@@ -51,7 +51,7 @@ Public Class TAseguradoraXCadena
 
                 ' The key is taken from the table's identity, which is why GetNext_Identity
                 ' does not supply one.
-                Sql_Id.Selected(New TField("IDENT_CURRENT('Aseguradora_x_Cadena')"))
+                Sql_Id.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, _Cols.Id keeps its old value but Insert still returns
                 ' True.
                 If Sql_Id.Open Then
@@ -79,7 +79,7 @@ Public Class TAseguradoraXCadena
 
             Sql.Table = "Aseguradora_x_Cadena"
 
-            Sql.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
+            Sql.Where(New TField("Aseguradora_x_Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If Sql.Execute Then
                 Return True
