@@ -43,9 +43,9 @@ Public Class TAseguradoraXCadenaAdmSeguro
 
             If _SqlInsert.Execute Then
                 Dim _SqlQuery As New TQuery(_Transaccion.Conexion)
-                ' Reads the table's current identity value to get the key of the row just
-                ' inserted.
-                _SqlQuery.Selected(New TField("IDENT_CURRENT('Aseguradora_x_Cadena_AdmSeguro')"))
+                ' Reads the last identity value produced on this connection's session to get
+                ' the key of the row just inserted.
+                _SqlQuery.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, Insert still returns True but Col.Id keeps whatever
                 ' value it had before.
                 If _SqlQuery.Open Then
