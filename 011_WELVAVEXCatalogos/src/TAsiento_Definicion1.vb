@@ -79,7 +79,6 @@ Public Class TAsiento_Definicion1
         Try
             Dim UpD As New TUpdate(_Transaccion.Conexion)
             UpD.Table = "CON_Asiento_Definicion"
-            UpD.SetValue("Consecutivo", New TValue(_Cols.Consecutivo))
             UpD.SetValue("Asiento_TipoCTa", New TValue(_Cols.TipoCTa))
             UpD.SetValue("Asiento_Cuenta_Conta", New TValue(_Cols.Cuenta_Conta))
             UpD.SetValue("Asiento_Cuenta_Conta_Nombre", New TValue(_Cols.Cuenta_Conta_Nombre))
@@ -246,6 +245,7 @@ Public Class TAsiento_Definicion1
             Else
                 Modificar_Insertar_Registros(pDS, Asiento_Insertar)
             End If
+            Return True
 
         Catch ex As Exception
             _MsgError = ex.Message
