@@ -33,13 +33,13 @@ Public Class TAtributo
       oInsert.Into("Tipo_Orden", New TValue(_Cols.Tipo_Orden))
       oInsert.Into("Fec_Actualizacion", New TValue(Now))
 
-      ' After a successful insert, the new key is read back with IDENT_CURRENT('Atributo') and
+      ' After a successful insert, the new key is read back with @@IDENTITY on this connection and
       ' stored in Col.Id. If that read fails, Insert still returns True and Col.Id keeps its old
       ' value.
       If oInsert.Execute() Then
         Dim Id As New TQuery(_Transaccion.Conexion)
 
-        Id.Selected(New TField("IDENT_CURRENT('Atributo')"))
+        Id.Selected(New TField("@@IDENTITY"))
 
         If Id.Open Then
           _Cols.Id = Id.Data.Rows(0).Item(0)
