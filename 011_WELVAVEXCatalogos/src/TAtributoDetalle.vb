@@ -30,9 +30,9 @@ Public Class TAtributoDetalle
             vSQL.Into("Fec_Actualizacion", New TValue(Now))
             If vSQL.Execute() Then
                 Dim lsql = New TQuery(_Transaccion.Conexion)
-                ' The new key is read back through IDENT_CURRENT on Atributo_Detalle. If that read
+                ' The new key is read back through @@IDENTITY on this connection. If that read
                 ' fails, Insert still returns True and Col.Id keeps its previous value.
-                lsql.Selected(New TField("IDENT_CURRENT('Atributo_Detalle')"))
+                lsql.Selected(New TField("@@IDENTITY"))
                 If lsql.Open() Then
                     _Cols.Id = lsql.Data.Rows(0)(0)
                 End If
