@@ -579,7 +579,7 @@ Public Class TAutorizadorServicio
 	End Function
 
 	''' <summary>
-	''' This applies the same rule as GetNext_Identity, counting only ids above 1000 within
+	''' This applies the same rule as GetNext_Identity, counting only ids from 1000 up within
 	''' Col.Emp_Id. A maximum of 1004 gives 1005. Any failure is logged and also returns 1000,
 	''' so callers cannot tell an error from a first identifier by the value alone.
 	''' </summary>
@@ -596,13 +596,13 @@ Public Class TAutorizadorServicio
 				.From(New TFrom("Autorizador_Servicio", "A", True))
 
 				.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
-				.Where(New TField("Autorizador_Id"), OperadoresFiltros.Mayor, New TValue(1000))
+				.Where(New TField("Autorizador_Id"), OperadoresFiltros.Mayor, New TValue(999))
 
 				If .Open Then
 
-					If .RowCount > 0 Then
+					If .RowCount > 0 AndAlso Not IsDBNull(.Data.Rows(0)("Maximo")) Then
 
-						' This adds one to the highest id found above 1000, so a maximum of
+						' This adds one to the highest id found from 1000 up, so a maximum of
 						' 1010 yields 1011.
 						Return CLng(.Data.Rows(0)("Maximo") + 1)
 
@@ -677,9 +677,9 @@ Public Class TAutorizadorServicio
 	End Sub
 
 	''' <summary>
-	''' Only identifiers above 1000 are considered, so low identifiers never move the sequence.
+	''' Only identifiers of 1000 and above are considered, so low identifiers never move the sequence.
 	''' For example, with ids 3, 1001 and 1004 in the company, the maximum is 1004 and the
-	''' method returns 1005. If no id is above 1000, MAX yields DBNull and 1000 is returned.
+	''' method returns 1005. If no id is 1000 or above, MAX yields DBNull and 1000 is returned.
 	''' </summary>
 	Protected Overrides Function GetNext_Identity() As Long
 
@@ -689,7 +689,7 @@ Public Class TAutorizadorServicio
 			.Selected(New TMax(New TField("A", "Autorizador_Id"), "Maximo"))
 			.From(New TFrom("Autorizador_Servicio", "A", True))
 			.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
-			.Where(New TField("Autorizador_Id"), OperadoresFiltros.Mayor, New TValue(1000))
+			.Where(New TField("Autorizador_Id"), OperadoresFiltros.Mayor, New TValue(999))
 
 			If .Open Then
 
@@ -703,6 +703,9 @@ Public Class TAutorizadorServicio
 				End If
 
 			Else
+
+				Metodos.Save_Msg(Me, .MSG_Error, "GetNext_Identity")
+				_MsgError = .MSG_Error
 
 				Return 1000
 
