@@ -133,6 +133,7 @@ Public Class TAutorizadorServicioBitacora
     Public Overrides Function ListKey() As Boolean
         Try
             Dim Q As New TQuery(_Transaccion.Conexion)
+            Q.Selected(New TField("A", "Bitacora_Id"))
             Q.Selected(New TField("A", "Emp_id"))
             Q.Selected(New TField("A", "Suc_id"))
             Q.Selected(New TField("A", "Caja_id"))
@@ -336,12 +337,13 @@ Public Class TAutorizadorServicioBitacora
     End Function
 
     ''' <summary>
-    ''' Loads only company, authorizer and status from the first row. All other columns keep the
+    ''' Loads only id, company, authorizer and status from the first row. All other columns keep the
     ''' values set by Initialize.
     ''' </summary>
     Protected Overrides Sub Record_Load()
         _Cols.Initialize()
         With _Data.Tables(0).Rows(0)
+            _Cols.Bitacora_Id = .Item("Bitacora_Id")
             _Cols.Emp_Id = .Item("Emp_Id")
             _Cols.Autorizador_Id = .Item("Autorizador_Id")
             _Cols.Estado = .Item("Bitacora_Estado")
