@@ -55,8 +55,8 @@ Public Class TAutorizadorServicioXCadena
                 .Into("AxC_Fec_Actualizacion", New TValue(Now))
                 .Into("AXC_TimeOut", New TValue(Me._Cols.Autorizador_TimeOut))
                 .Into("AXC_Intentos_TimeOut", New TValue(Me._Cols.Autorizador_Intentos_TimeOut))
-                ' This insert never sets AxC_Activa_Confirmacion_Recargas; of the write methods
-                ' here, only Modify writes that column.
+                ' This insert and Modify both write AxC_Activa_Confirmacion_Recargas.
+                .Into("AxC_Activa_Confirmacion_Recargas", New TValue(Me._Cols.Autorizador_Activa_Confirmacion_Recargas))
                 .Into("AxC_URL_Paquetes", New TValue(Me._Cols.Autorizador_URL_Paquetes))
                 If .Execute Then
                     Insert = True
