@@ -104,6 +104,7 @@ Public Class TAutorizadorServicioXSucursal
                                 oUpdate.Clear()
                             Else
                                 Save_Msg(Me, oUpdate.MSG_Error, "Modify")
+                                _MsgError = oUpdate.MSG_Error
                                 Return False
                             End If
                         Else
@@ -124,7 +125,9 @@ Public Class TAutorizadorServicioXSucursal
 
                         End If
                     Else
-                        Call Remove()
+                        If Remove() = False Then
+                            Return False
+                        End If
                     End If
 
                 Next
@@ -491,7 +494,7 @@ Public Class TAutorizadorServicioXSucursal
 
             ' The lookup decides the action. An existing row with Activacion True gets its code
             ' and date updated, and an existing row with Activacion False is deleted. A missing
-            ' row is inserted with its code whatever Activacion holds.
+            ' row is inserted with its code only when Activacion is True.
             If oData_Validacion.Open Then
                 If oData_Validacion.RowCount > 0 Then
                     If Autorizador.Activacion Then
@@ -525,7 +528,7 @@ Public Class TAutorizadorServicioXSucursal
                         End If
 
                     End If
-                Else
+                ElseIf Autorizador.Activacion Then
                     ' This insert also writes AxS_CodigoInterno, so a new assignment carries its
                     ' code from the start.
                     Dim oInsert As New TInsert(_Transaccion.Conexion)
