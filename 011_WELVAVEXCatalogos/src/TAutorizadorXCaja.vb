@@ -367,6 +367,10 @@ Public Class TAutorizadorXCaja
             ' The register row must belong to a branch the authorizer is linked to, not just to
             ' the same company.
             _Query.Where(New TField("D", "Suc_id"), New TField("E", "Suc_Id"))
+            ' A kind 1 authorizer keeps one terminal per card operation, so its register row must be
+            ' the requested operation's; a kind 0 authorizer keeps one terminal per register.
+            _Query.WhereOR(True, New TWhere(New TField("A", "Autorizador_Terminal_Operacion"), OperadoresFiltros.Igual, New TValue(0)),
+                           New TWhere(New TField("C", "Tarjeta_Operacion_Id"), OperadoresFiltros.Igual, New TField("E", "Tarjeta_Operacion_Id")))
 
             _Query.Where(New TField("E", "Emp_Id"), New TValue(pEmp_id))
             _Query.Where(New TField("E", "Suc_id"), New TValue(pSuc_id))
@@ -709,6 +713,7 @@ Public Class TAutorizadorXCaja
             _Cols.Emp_Id = .Item("Emp_Id")
             _Cols.Autorizador_Id = .Item("Autorizador_Id")
             _Cols.Suc_id = IIf(Not IsDBNull(.Item("Suc_Id")), .Item("Suc_Id"), "")
+            _Cols.Caja_id = .Item("Caja_Id")
             _Cols.AxC_Caja_Codigo = IIf(Not IsDBNull(.Item("AxC_Caja_Codigo")), .Item("AxC_Caja_Codigo"), "")
             _Cols.AxC_Caja_Terminal = IIf(Not IsDBNull(.Item("AxC_Caja_Terminal")), .Item("AxC_Caja_Terminal"), "")
             _Cols.Operacion_Id = IIf(Not IsDBNull(.Item("Tarjeta_Operacion_Id")), .Item("Tarjeta_Operacion_Id"), "")
