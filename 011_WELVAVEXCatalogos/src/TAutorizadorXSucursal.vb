@@ -266,6 +266,7 @@ Public Class TAutorizadorXSucursal
                 Return False
             End If
         Else
+            Throw New Exception(_Query.MSG_Error)
 
         End If
 
