@@ -29,7 +29,7 @@ Public Class TAutorizadorXTarjeta
 
     ''' <summary>
     ''' Returns True only when no row exists yet for this company, authorizer and card. If the query
-    ''' cannot be opened it also returns False, so Insert shows the duplicate message.
+    ''' cannot be opened it throws with the database error, which Insert reports.
     ''' </summary>
     Private Function ValidarInsert() As Boolean
 
@@ -51,7 +51,7 @@ Public Class TAutorizadorXTarjeta
             If Not bExists Then Return False
             Return True
         Else
-            Return False
+            Throw New System.Exception(SelData.MSG_Error)
         End If
 
     End Function
@@ -174,7 +174,8 @@ Public Class TAutorizadorXTarjeta
 
             ' Loads the stored row so that _Cols.Consecutivo is filled before the delete, when it
             ' can still be read; the deletion log entry below needs it.
-            ListKey()
+            _Eof = False
+            If Not ListKey() AndAlso Not _Eof Then Throw New System.Exception(_MsgError)
 
             Dim SQL As New TDelete(_Transaccion.Conexion)
 
@@ -553,6 +554,28 @@ Public Class TAutorizadorXTarjeta
 
     End Function
 
+    ''' <summary>
+    ''' Looks up the pair holding pOrden. When no pair holds it, Col is reloaded and False is
+    ''' returned, so the caller moves nothing; a failed query throws.
+    ''' </summary>
+    Private Function Buscar_Vecino(ByVal pOrden As Integer, ByRef pVecino As TRegAutorizadorXTarjeta) As Boolean
+        Dim Emp_Id As Integer = _Cols.Emp_Id
+        Dim Autorizador_Id As Integer = _Cols.Autorizador_Id
+        Dim Tarjeta_Id As Integer = _Cols.Tarjeta_Id
+        _Eof = False
+        _MsgError = ""
+        pVecino = ListKeyXOrden(pOrden)
+        If Not _Eof Then
+            If _MsgError <> "" Then Throw New System.Exception(_MsgError)
+            Return True
+        End If
+        _Cols.Emp_Id = Emp_Id
+        _Cols.Autorizador_Id = Autorizador_Id
+        _Cols.Tarjeta_Id = Tarjeta_Id
+        ListKey()
+        Return False
+    End Function
+
     Public Function Subir_Nivel() As Boolean
 
         Try
@@ -566,7 +589,8 @@ Public Class TAutorizadorXTarjeta
 
             ' Look up the neighbour before the update below: once this pair takes order Orden - 1,
             ' two rows would share that order and the lookup could return this same pair.
-            Dim IdAnterior As TRegAutorizadorXTarjeta = ListKeyXOrden(Orden_Ant)
+            Dim IdAnterior As TRegAutorizadorXTarjeta = Nothing
+            If Not Buscar_Vecino(Orden_Ant, IdAnterior) Then Return True
 
             'modificar el orden del registro solicitado
             Dim Sql1 As New TUpdate(_Transaccion.Conexion)
@@ -608,7 +632,8 @@ Public Class TAutorizadorXTarjeta
 
             ' Look up the neighbour before the update below: afterwards this pair would also hold
             ' Orden + 1 and could be returned instead.
-            Dim IdSiguiente As TRegAutorizadorXTarjeta = ListKeyXOrden(Orden_Sig)
+            Dim IdSiguiente As TRegAutorizadorXTarjeta = Nothing
+            If Not Buscar_Vecino(Orden_Sig, IdSiguiente) Then Return True
 
             'modificar el orden del registro solicitado
             Dim Sql1 As New TUpdate(_Transaccion.Conexion)
