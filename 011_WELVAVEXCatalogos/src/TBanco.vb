@@ -115,7 +115,10 @@ Public Class TBanco
                     _Transaccion.Commit()
 
                 Catch ex As Exception
-
+                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+                    _MsgError = ex.Message
+                    _Transaccion.Rollback()
+                    Return False
                 End Try
 
                 Return True
