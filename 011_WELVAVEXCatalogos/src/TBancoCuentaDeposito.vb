@@ -146,6 +146,10 @@ Public Class TBancoCuentaDeposito
                     End If
                     _Transaccion.Commit()
                 Catch ex As Exception
+                    Try
+                        _Transaccion.Rollback()
+                    Catch
+                    End Try
                 End Try
                 Return True
             Else
@@ -369,8 +373,8 @@ Public Class TBancoCuentaDeposito
                 Return Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query cannot be opened, the number is also 1.
-            Return 1
+            ' If the query cannot be opened, no number is given and the error is raised.
+            Throw New Exception(Q.MSG_Error)
         End If
     End Function
 
