@@ -83,11 +83,12 @@ Public Class TBitacoraAseguradora
     ''' </summary>
     ''' <returns>Boolean que representa el estado de la actualización si fue realizada o no</returns>
     Public Overrides Function Modify() As Boolean
-        ' No transaction is opened here. Each update executes on its own, so rows updated before a
-        ' failure stay updated.
+        ' A transaction is opened here, so a failure undoes every update made before it.
         Try
             Dim _Modify As New TUpdate(_Transaccion.Conexion)
             Dim odr As DataRow
+
+            _Transaccion.BeginTransaction()
 
             _Modify.Table = "Aseguradora_Bitacora_Encabezado"
             _Modify.SetValue("Aseguradora_Bitacora_Estado", New TValue(_Cols.Bitacora_Estado))
@@ -115,10 +116,9 @@ Public Class TBitacoraAseguradora
                         _Modify.Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
                         _Modify.Where(New TField("Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
                         _Modify.Where(New TField("Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
-                        ' Lines are matched by Articulo_Id, not by Detalle_Id. If an article
-                        ' appears twice in one log, both lines end up with the approval of
-                        ' whichever row is processed last.
-                        _Modify.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(odr("Articulo_Id")))
+                        ' Lines are matched by Detalle_Id, so an article that appears twice in one
+                        ' log keeps the approval of each of its lines.
+                        _Modify.Where(New TField("Detalle_Id"), OperadoresFiltros.Equal, New TValue(odr("Detalle_Id")))
 
                         If Not _Modify.Execute Then
                             Throw New Exception("No se ha podido actualizar la bitácora de la solicitud.")
@@ -131,13 +131,16 @@ Public Class TBitacoraAseguradora
                 ' If the header update fails, no item line is touched.
                 Save_Msg(Me, _Modify.MSG_Error, "Update")
                 _MsgError = _Modify.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
 
+            _Transaccion.Commit()
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Update")
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
 
@@ -213,9 +216,9 @@ Public Class TBitacoraAseguradora
             _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
             _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
 
-            ' A request id of 0 switches which value is compared with the request-id column.
+            ' A request id of 0 switches the lookup to the log id.
             If _Cols.Aseguradora_Bitacora_Solicitud_id = 0 Then
-                _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
+                _Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
             Else
                 _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
             End If
