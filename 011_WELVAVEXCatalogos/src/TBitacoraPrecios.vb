@@ -465,9 +465,10 @@ Public Class TBitacoraPrecios
             _Update.SetValue("AXS_Precio6", New TField("B", "Articulo_Precio6_Ant"))
             _Update.From(New TFrom("Articulo_x_Sucursal", "A", True))
             _Update.From(New TFrom("AXS_Bitacora_Precio_Detalle", "B", True))
-            ' The log id selects the detail rows, and the other three conditions match each one to
-            ' its branch and article row in Articulo_x_Sucursal. Articles of the log with no such
-            ' row are not changed.
+            ' The company and log id select the detail rows, and the other three conditions match
+            ' each one to its branch and article row in Articulo_x_Sucursal. Articles of the log
+            ' with no such row are not changed.
+            _Update.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
             _Update.Where(New TField("B", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
             _Update.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
             _Update.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
@@ -739,6 +740,7 @@ Public Class TBitacoraPrecios
                 .From(_Join)
                 ' Only the detail rows of this log are updated. Bitacora_Id must already be set by
                 ' Insertar_Encabezado.
+                .Where(New TField("ASBPD", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("ASBPD", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bitacora_Id))
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
