@@ -289,7 +289,9 @@ Public Class TBodega
           If Not _Bitacora.Guardar() Then Throw New Exception(_Bitacora.MSG_Error)
           _Transaccion.Commit()
         Catch ex As Exception
-
+          _Transaccion.Rollback()
+          Save_Msg(Me, ex.Message, "Remove")
+          _MsgError = ex.Message
         End Try
         Return True
       Else
@@ -702,7 +704,10 @@ Public Class TBodega
           If Not _Bitacora.Guardar() Then Throw New Exception(_Bitacora.MSG_Error)
           _Transaccion.Commit()
         Catch ex As Exception
-
+          _Transaccion.Rollback()
+          Save_Msg(Me, ex.Message, "Eliminar_Bodega")
+          _MsgError = ex.Message
+          Return False
         End Try
         Return True
       Else
@@ -881,7 +886,7 @@ Public Class TBodega
   ''' <summary>
   ''' Ids are numbered per company and branch as the highest existing id plus one. For example, if
   ''' the highest Bodega_Id is 4, the next is 5. With no rows MAX is NULL and the result is 1, and
-  ''' a failed query also gives 1.
+  ''' a failed query throws with its error.
   ''' </summary>
   Protected Overrides Function GetNext_Identity() As Long
     Dim MyData As New TQuery(_Transaccion.Conexion())
@@ -896,7 +901,7 @@ Public Class TBodega
         Return MyData.Data.Rows(0)("Maximo") + 1
       End If
     Else
-      Return 1
+      Throw New Exception(MyData.MSG_Error)
     End If
   End Function
 End Class
