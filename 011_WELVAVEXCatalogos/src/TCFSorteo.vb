@@ -315,8 +315,8 @@ Public Class TCFSorteo : Inherits TManagerTable
 
     ''' <summary>
     ''' The next draw number is the highest Sorteo_Id for the company, across all its plans, plus
-    ''' one. For example, draws 1, 2 and 7 give 8. A company with no draws gets 1, and so does a
-    ''' query that fails to open.
+    ''' one. For example, draws 1, 2 and 7 give 8. A company with no draws gets 1, and a query
+    ''' that fails to open raises an exception.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Tabla As New TQuery(_Transaccion.Conexion)
@@ -333,7 +333,7 @@ Public Class TCFSorteo : Inherits TManagerTable
                 Return Tabla.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Tabla.MSG_Error)
         End If
 
     End Function
