@@ -116,7 +116,7 @@ Public Class TCFTarjetaActiva
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "CF_Tarjeta_Descripcion"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then
@@ -187,8 +187,9 @@ Public Class TCFTarjetaActiva
             Query.Selected(New TField("CF_Tarjeta_Id"))
             Query.From(New TFrom("Cliente_Frecuente_Tarjeta_Activa", True))
 
-            ' A row is returned only if Desde passes this pair and Hasta passes the next pair. The
-            ' range is accepted only when no row comes back.
+            ' A row is returned when Desde or Hasta falls inside a stored range: each WhereOR joins
+            ' its pair with AND, and the two pairs are joined with OR. The range is accepted only
+            ' when no row comes back.
             Query.WhereOR( _
                 New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MayorIgual, New TField("CF_Tarjeta_Desde"), Nothing), _
                 New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MenorIgual, New TField("CF_Tarjeta_Hasta"), Nothing) _
