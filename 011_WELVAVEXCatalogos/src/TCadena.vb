@@ -148,10 +148,13 @@ Public Class TCadena
                     If Not _Bitacora.Guardar() Then Throw New Exception(_Bitacora.MSG_Error)
                     _Transaccion.Commit()
                 Catch ex As Exception
-
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message.ToString(), ex.Source.ToString())
+                    _MsgError = ex.Message.ToString()
+                    Return False
                 End Try
 
-                ' The return value reflects only the delete of the chain row above.
+                ' Reaching this point means the chain row, its parameters and the log were all saved.
                 Return True
             Else
                 Save_Msg(Me, Obj.MSG_Error, "Remove")
@@ -319,7 +322,7 @@ Public Class TCadena
                 ' The keys used here must match the aliases in the select above, including the
                 ' accented "Teléfono".
                 lista_ = (From A In Obj.Data.Rows Select _
-                          New TRegCadena() With { .Cadena_Id = A("Id"), .Nombre = A("Nombre"), .Gerente = A("Gerente"), .Telefono = A("Teléfono")}).ToList
+                          New TRegCadena() With { .Cadena_Id = A("Id"), .Nombre = A("Nombre"), .Gerente = IIf(IsDBNull(A("Gerente")) = False, A("Gerente"), ""), .Telefono = IIf(IsDBNull(A("Teléfono")) = False, A("Teléfono"), "")}).ToList
             Else
                 Throw New Exception(Obj.MSG_Error)
             End If
@@ -339,6 +342,8 @@ Public Class TCadena
             Dim Obj As New TQuery(_Transaccion.Conexion)
 
             Obj.Selected(New TField("A", "Cadena_Id", "Id"))
+            Obj.Selected(New TField("A", "Emp_Id", "Emp_Id"))
+            Obj.Selected(New TField("A", "Cadena_Id", "Cadena_Id"))
             Obj.Selected(New TField("A", "Tipo_Asiento_Def", "Tipo_Asiento_Def"))
             Obj.Selected(New TField("A", "Tipo_Asiento_id", "Tipo_Asiento_id"))
             Obj.Selected(New TField("A", "Tipo_Asiento_Descripcion", "Tipo_Asiento_Descripcion"))
@@ -444,6 +449,7 @@ Public Class TCadena
             Obj.Param(New TValue(pLlave), TTipoParamSP.Entrada)
             If Obj.Execute() Then
                 Obj.Data.TableName = "Cosecutivo"
+                If _Data.Tables.Contains("Cosecutivo") Then _Data.Tables.Remove("Cosecutivo")
                 ' Unlike the list methods, this adds the result to _Data without calling Clear.
                 _Data.Tables.Add(Obj.Data)
 
