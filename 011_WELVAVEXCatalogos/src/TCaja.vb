@@ -191,9 +191,9 @@ Public Class TCaja
 
                 _Bitacora.Add("Caja", qDelete.SQL, _Cols.Emp_Id, _Cols.Suc_Id, _Cols.Caja_Id, 0, "")
 
-                ' The log is saved in its own transaction. Any error saving it is caught here
-                ' and does not change the result, so Remove returns True whenever the delete
-                ' itself succeeded.
+                ' The log is saved in its own transaction. Any error saving it is logged, its
+                ' transaction rolled back, and it does not change the result, so Remove returns
+                ' True whenever the delete itself succeeded.
                 Try
                     _Transaccion.BeginTransaction()
                     If Not _Bitacora.Guardar Then
@@ -201,7 +201,9 @@ Public Class TCaja
                     End If
                     _Transaccion.Commit()
                 Catch ex As Exception
-
+                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
+                    _Transaccion.Rollback()
                 End Try
 
                 Return True
