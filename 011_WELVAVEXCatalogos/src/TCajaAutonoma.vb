@@ -257,7 +257,7 @@ Public Class TCajaAutonoma
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(Myquery.MSG_Error)
             End If
 
         End With
