@@ -130,7 +130,7 @@ Public Class TCajaLector
                     End If
                     _Transaccion.Commit()
                 Catch ex As Exception
-
+                    _Transaccion.RollBack()
                 End Try
                 Return True
             Else
