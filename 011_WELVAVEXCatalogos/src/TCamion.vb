@@ -331,8 +331,8 @@ Public Class TCamion
                 Return CLng(Query.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            ' A failed query also returns 1 and does not record an error.
-            Return 1
+            ' A failed query throws, so the calling method's catch logs it and returns False.
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 End Class
