@@ -91,12 +91,13 @@ Public Class TCampoCustom
     End Function
 
     ''' <summary>
-    ''' Matches on Tabla_Id and Campo_Id only, not Emp_Id.
+    ''' Matches on Emp_Id, Tabla_Id and Campo_Id.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Try
             Dim Qry As New TDelete(_Transaccion.Conexion)
             Qry.Table = "Campo_Custom"
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
             Qry.Where(New TField("Tabla_Id"), OperadoresFiltros.igual, New TValue(_Cols.Tabla_Id))
             Qry.Where(New TField("Campo_Id"), OperadoresFiltros.igual, New TValue(_Cols.Campo_Id))
             If Qry.Execute Then
@@ -234,12 +235,12 @@ Public Class TCampoCustom
                     _Cols.Campo_Id = fila("Id")
                     _Cols.Nombre = fila("Nombre").ToString
                     _Cols.Tipo = fila("Tipo")
-                    ' A failed Insert or Modify leaves its message in _MsgError without stopping
-                    ' the loop, and the method still returns True.
+                    ' A failed Insert or Modify stops the loop, and the method returns False with
+                    ' its message in _MsgError.
                     If ExisteCampoCustom() Then
-                        Modify()
+                        If Not Modify() Then Throw New Exception(_MsgError)
                     Else
-                        Insert()
+                        If Not Insert() Then Throw New Exception(_MsgError)
                     End If
                     'Actualizar el menu
                     VerificarMenu(pRolId, pUsuarioId)
@@ -395,13 +396,14 @@ Public Class TCampoCustom
     End Function
 
     ''' <summary>
-    ''' Filters on Tabla_Id and Campo_Id only. It succeeds when there are no rows to delete, so
+    ''' Filters on Emp_Id, Tabla_Id and Campo_Id. It succeeds when there are no rows to delete, so
     ''' non-list fields pass through it too.
     ''' </summary>
     Private Function BorrarValoresCampoCustomCompuesto() As Boolean
         Try
             Dim Qry As New TDelete(_Transaccion.Conexion)
             Qry.Table = "campo_custom_predefinido"
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
             Qry.Where(New TField("Tabla_Id"), OperadoresFiltros.igual, New TValue(_Cols.Tabla_Id))
             Qry.Where(New TField("Campo_Id"), OperadoresFiltros.igual, New TValue(_Cols.Campo_Id))
             Return Qry.Execute
@@ -549,7 +551,7 @@ Public Class TCampoCustom
                                 Qry.Into("Menu_Id", New TValue(pMenuId))
                                 Qry.Into("Opcion_Id", New TValue(1))
                                 Qry.Into("Usuario_Id", New TValue(pUsuarioId))
-                                Qry.Execute()
+                                If Not Qry.Execute Then Throw New Exception(Qry.MSG_Error)
                             Else
                                 Throw New Exception(Qry.MSG_Error)
                             End If
