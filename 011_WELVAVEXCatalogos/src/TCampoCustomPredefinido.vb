@@ -222,7 +222,7 @@ Public Class TCampoCustomPredefinido : Inherits TManagerTable
             sql.Selected(New TField("B", "Predefinido_Id"))
             sql.Selected(New TField("B", "Predefinido_Nombre"))
 
-            ' _Data is not cleared first, so this result is added after any tables already held.
+            ' _Data is cleared first, so this result replaces any tables already held.
             sql.From(New TFrom("Campo_Custom", "A", True))
             sql.From(New TFrom("Campo_Custom_Predefinido", "B", True))
 
@@ -238,6 +238,7 @@ Public Class TCampoCustomPredefinido : Inherits TManagerTable
             sql.OrdenBy("B", "Predefinido_Id", TipoOrden.Ascendente)
             If sql.Open Then
                 If sql.RowCount > 0 Then
+                    Clear()
                     _Data.Tables.Add(sql.Data)
                     Return True
                 End If
