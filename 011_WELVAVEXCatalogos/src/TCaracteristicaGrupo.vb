@@ -34,9 +34,9 @@ Public Class TCaracteristicaGrupo
 
             If _Sql.Execute Then
                 Dim _QueryMax As New TQuery(_Transaccion.Conexion)
-                ' Fills _Cols.Id with the identity last generated for the table. If this query
+                ' Fills _Cols.Id with the identity last generated on this connection. If this query
                 ' fails, Id keeps its old value and Insert still returns True.
-                _QueryMax.Selected(New TField("IDENT_CURRENT('Caracteristica_Grupo')"))
+                _QueryMax.Selected(New TField("@@IDENTITY"))
                 If _QueryMax.Open Then
                     _Cols.Id = _QueryMax.Data.Rows(0)(0)
                 End If
