@@ -45,10 +45,10 @@ Public Class TCaracteristicaSubGrupo
             mQry.Into("Fecha_Ultima_Actualizacion", New AccesoDatos.TValue(Now))
             If mQry.Execute Then
                 Dim mQryId As New AccesoDatos.TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT gives the last identity generated for the table and is read on the
+                ' @@IDENTITY gives the last identity generated in this session and is read on the
                 ' same connection right after the insert. If this query does not open, Id keeps
                 ' its previous value and Insert still returns True.
-                mQryId.Selected(New AccesoDatos.TField("IDENT_CURRENT('Caracteristica_SubGrupo')"))
+                mQryId.Selected(New AccesoDatos.TField("@@IDENTITY"))
                 If mQryId.Open() Then
                     _Cols.Id = mQryId.Data.Rows(0).Item(0)
                 End If
