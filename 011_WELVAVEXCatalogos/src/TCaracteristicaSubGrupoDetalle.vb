@@ -37,9 +37,9 @@ Public Class TCaracteristicaSubGrupoDetalle
 
             If vInsert.Execute Then
                 Dim vSql As New AccesoDatos.TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT returns the last identity generated for this table in any session
-                ' or scope.
-                vSql.Selected(New TField("IDENT_CURRENT('Caracteristica_SubGrupo_Detalle')"))
+                ' @@IDENTITY returns the last identity generated in this session, that is on this
+                ' connection.
+                vSql.Selected(New TField("@@IDENTITY"))
                 If vSql.Open Then
                     _Cols.Id = CInt(vSql.Data.Rows(0)(0))
                 End If
@@ -163,7 +163,7 @@ Public Class TCaracteristicaSubGrupoDetalle
                          Select New TRegCaracteristicaSubGrupoDetalle With {.CaracterSubGrupo_Id = A("CaracterSubGrupo_Id"),
                                                                             .Descripcion = A("Descripcion"),
                                                                             .Id = A("Id"),
-                                                                            .Imagen = A("Imagen"),
+                                                                            .Imagen = If(A("Imagen") Is DBNull.Value, "", A("Imagen")),
                                                                             .Nombre = A("Nombre"),
                                                                             .Orden = A("Orden")
                                                                             }).ToList()
