@@ -142,8 +142,8 @@ Partial Public Class TCargaXTabla
 
     ''' <summary>
     ''' The next id is the highest Tabla_id within the same BD_id plus one. For example, a maximum
-    ''' of 7 gives 8. When no rows match, MAX yields NULL and 1 is returned. A failed query also
-    ''' returns 1.
+    ''' of 7 gives 8. When no rows match, MAX yields NULL and 1 is returned. A failed query
+    ''' throws.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim vQuery As New TQuery(_Transaccion.Conexion)
@@ -157,7 +157,7 @@ Partial Public Class TCargaXTabla
                 Return CLng(vQuery.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(vQuery.MSG_Error)
         End If
     End Function
 
