@@ -131,9 +131,9 @@ Partial Public Class TCargaXTabla
             Case "smallint", "int"
                 Validar_Smallint_Int(pColumna, pLargo, pValoresXDefecto, pTabla, pTipoDato)
             Case "money", "decimal"
-                ' Only the exact lowercase "decimal" maps to DECIMAL(18,3); any other value
+                ' "decimal" in any casing maps to DECIMAL(18,3); any other value
                 ' reaching this case gets MONEY.
-                Validar_Money_Decimal(pColumna, pLargo, pValoresXDefecto, pTabla, IIf(pTipoDato = "decimal", "DECIMAL(18,3)", "MONEY"), pTipo)
+                Validar_Money_Decimal(pColumna, pLargo, pValoresXDefecto, pTabla, IIf(tipo = "decimal", "DECIMAL(18,3)", "MONEY"), pTipo)
             Case "datetime"
                 Validar_Datetime(pColumna, pLargo, pValoresXDefecto, pTabla, pTipoDato)
             Case "float"
