@@ -47,7 +47,7 @@ Partial Public Class TCargaXTabla
                 ' value is read as a range like '[0,100]', which gives pValores "0" and "100".
                 ' It needs exactly one comma, or reading pValores(1) throws.
                 If pValoresXDefecto.IndexOf("(") > -1 Then
-                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes', " & pValoresXDefecto & "'.|')"))
+                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                     .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
                 Else
@@ -143,7 +143,7 @@ Partial Public Class TCargaXTabla
             With New TUpdate(_Transaccion.Conexion)
                 .Table = pTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
-                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes', " & pValoresXDefecto & "'.|')"))
+                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                     .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
                 Else
@@ -179,7 +179,7 @@ Partial Public Class TCargaXTabla
             ' This compares the raw column before any CONVERT to the target type. Doing it in
             ' this order means a value such as 40000 for smallint gets an error message
             ' instead of an overflow that would abort the statement.
-            .Where(New TField(pColumna), OperadoresFiltros.Mayor_que, New TValue(IIf(pTipoDato.ToLower = "smallint", 32767, Integer.MaxValue)))
+            .Where(New TField("CONVERT(float, REPLACE(" & pColumna & ", ',', ''))"), OperadoresFiltros.Mayor_que, New TValue(IIf(pTipoDato.ToLower = "smallint", 32767, Integer.MaxValue)))
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -198,7 +198,7 @@ Partial Public Class TCargaXTabla
             With New TUpdate(_Transaccion.Conexion)
                 .Table = pTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
-                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes', " & pValoresXDefecto & "'.|')"))
+                    .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                     .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
                 Else
