@@ -50,8 +50,8 @@ Partial Public Class TCargaXTabla
                 ' before loading.
                 .Selected(New TField("top(1) Prov_Id"))
                 .From(New TFrom(pTablaTemp, True))
-                ' If the read fails or the temp table is empty, nothing is cleared and the load
-                ' continues with update and insert.
+                ' If the temp table is empty, nothing is cleared and the load continues with
+                ' update and insert. A failed read stops the load.
                 If .Open Then
                     If .RowCount > 0 Then
                         ' A failed delete throws, which stops the load before any row is updated
@@ -60,6 +60,8 @@ Partial Public Class TCargaXTabla
                             Throw New System.Exception("Se produjo un error eliminando los articulos asociados al proveedor.")
                         End If
                     End If
+                Else
+                    Throw New System.Exception(.MSG_Error)
                 End If
             End With
         End If
@@ -170,6 +172,8 @@ Partial Public Class TCargaXTabla
 
                         End If
                     End If
+                Else
+                    Throw New System.Exception(.MSG_Error)
                 End If
             End With
         End If
@@ -468,7 +472,7 @@ Partial Public Class TCargaXTabla
                         Throw New System.Exception("No se obtuvo el identificador de la aseguradora para inactivar las pólizas.")
                     End If
                 Else
-                    ' A failed read also stops the policy load. In the other loads a failed read
+                    ' A failed read also stops the policy load. In the agreement loads a failed read
                     ' skips the clearing step without raising an error.
                     Throw New System.Exception(.MSG_Error)
                 End If
