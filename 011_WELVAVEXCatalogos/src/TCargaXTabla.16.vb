@@ -336,11 +336,11 @@ Partial Public Class TCargaXTabla
             End If
         End With
 
-        ' IDENT_CURRENT returns the last identity value generated for the table in any session.
+        ' @@IDENTITY returns the last identity value generated in this connection's session.
         ' The id read here links the detail rows and the stored procedure call to the header. If
         ' Open fails, precio_id stays 0 and the detail rows get 0.
         sel = New TQuery(_Transaccion.Conexion)
-        sel.Selected(New TField("IDENT_CURRENT('Carga_Masiva_Precio_Encabezado')"))
+        sel.Selected(New TField("@@IDENTITY"))
 
         If sel.Open() Then
             precio_id = sel.Data.Rows(0).Item(0)
