@@ -55,7 +55,7 @@ Partial Public Class TCargaXTabla
 
                 ' Distinct leaves one message per line when a row matches more than once.
                 Return String.Join("", (From dr In Query.Data.Rows
-                                        Select "Fila: " & dr.Item("linea") & ". No se pueden aplicar cambios en los datos asociados al articulo: " & dr.Item("Articulo_Id") & ", porque existe más de un registro en la promoción con esta fecha de inicio y fin en el sistema." & "|").Distinct().ToArray())
+                                        Select "Fila: " & dr.Item("linea") & ". No se pueden aplicar cambios en los datos asociados al articulo: " & dr.Item("Articulo_Id") & ", porque existe más de un registro en la promoción con esta fecha de inicio y fin en el sistema." & "|").Distinct().ToArray()) & mensaje
 
             End If
         Else
@@ -86,10 +86,8 @@ Partial Public Class TCargaXTabla
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField(pEmpId))
                 ' Excludes pPromoId so a promotion is never reported against itself.
                 .Where(New TField("", "convert(int,Promocion_Cupon_Id)"), OperadoresFiltros.Diferente, New TField(pPromoId))
-                .WhereOR(New TWhere(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MayorIgual, New TValue(pFecha_Inicial)),
-                         New TWhere(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MenorIgual, New TValue(pFecha_Inicial)))
-                .WhereOR(New TWhere(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MayorIgual, New TValue(pFecha_Final)),
-                         New TWhere(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MenorIgual, New TValue(pFecha_Final)))
+                .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(pFecha_Final))
+                .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(pFecha_Inicial))
             End With
 
             If Query.Open Then
@@ -171,7 +169,7 @@ Partial Public Class TCargaXTabla
             End If
         Else
             _MsgError = subquery.MSG_Error
-            Return False
+            Throw New Exception(subquery.MSG_Error)
         End If
 
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -184,11 +182,9 @@ Partial Public Class TCargaXTabla
             ' conflict.
             .Where(New TField("", "convert(int,Promocion_Cupon_Id)"), OperadoresFiltros.Diferente, New TField(pPromoid))
 
-            .WhereOR(New TWhere(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MayorIgual, New TValue(fecha_inicial)),
-                     New TWhere(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MenorIgual, New TValue(fecha_inicial)))
+            .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(fecha_Final))
 
-            .WhereOR(New TWhere(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MayorIgual, New TValue(fecha_Final)),
-                     New TWhere(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MenorIgual, New TValue(fecha_Final)))
+            .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(fecha_inicial))
         End With
 
         Const nameTMP As String = "Promocion_Cupon"
@@ -327,6 +323,7 @@ Partial Public Class TCargaXTabla
 
                     Dim Tabla As String = dr.Item("Tabla")
 
+                    ARealizar = True
                     Select Case Tabla.ToString()
                         ' For table 62, sublevel tables deeper than SubNivelesCategoria are meant
                         ' to be skipped. For example, with 2 levels, SubCategoria3 and
@@ -374,7 +371,7 @@ Partial Public Class TCargaXTabla
                             .From(x)
 
                             For Each item As String In llave
-                                .Where(New TField("B", item), OperadoresFiltros.Distinto, New TValue("NULL"))
+                                .Where(New TField("B", item), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                             Next
                         End With
 
