@@ -324,6 +324,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
         With LimpiarAsocioPoliza
             .Selected(New WELVAVEX.AccesoDatos.TField("tmp", String.Join(" , tmp.", llavetabla)))
             .Selected(New WELVAVEX.AccesoDatos.TField("tmp", "linea"))
+            .Selected(New WELVAVEX.AccesoDatos.TField("tmp", "afiliado_nombre"))
             .From(New WELVAVEX.AccesoDatos.TFrom(pTabla, "A"))
             .From(join)
             .OrdenBy(New WELVAVEX.AccesoDatos.TField("tmp", "linea"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
@@ -334,12 +335,12 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
                     ' When any titular conflict is found, the temporary load table is dropped
                     ' before the messages are returned.
                     If Not Drop_Tabla_Temporal_Carga_Masiva(_Transaccion.Conexion.StringDeConexion, pTablaTemp) Then
-                        Msj = Msj & "Se produjo un error al eliminar la estructura de la tabla temporal " & pTabla & " se debe eliminar dicha tabla de forma manual."
+                        Msj = Msj & "Se produjo un error al eliminar la estructura de la tabla temporal " & pTablaTemp & " se debe eliminar dicha tabla de forma manual."
                     End If
 
                     ' Each offending line becomes one message ending in "|". Distinct drops the
                     ' repeats that arise when a line matches several target rows.
-                    Return String.Join("", .Data.Rows.Cast(Of Object).Select(Function(A) Catalogos.Resources.Lineas & A.item("linea") & _
+                    Return Msj & String.Join("", .Data.Rows.Cast(Of Object).Select(Function(A) Catalogos.Resources.Lineas & A.item("linea") & _
                                                                            ". El afiliado " & A.item("afiliado_nombre") & " no se puede cargar, ya que es Parentesco titular y este ya está asociado a la combinación del convenio y Carné del convenio.|").Distinct.ToArray)
                 End If
             Else
