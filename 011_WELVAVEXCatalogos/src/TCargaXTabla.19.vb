@@ -16,7 +16,8 @@ Partial Public Class TCargaXTabla
         Dim ldtCartera As New AccesoDatos.TQuery(_Transaccion.Conexion)
 
         With ldtCartera
-            .Selected(New AccesoDatos.TField("count(1)"))
+            .Selected(New AccesoDatos.TField("max(B.linea) linea"))
+            .Selected(New AccesoDatos.TField("max(B.afiliado_nombre) afiliado_nombre"))
             .From(New AccesoDatos.TFrom(ptablaTemp, "B", True))
             ' The array has one element, so Join returns it unchanged. The HAVING clause rides on
             ' the GROUP BY text, so only card-number and relationship pairs seen more than once
@@ -24,7 +25,7 @@ Partial Public Class TCargaXTabla
             .GroupBy("B", String.Join(" ,B.", {" B.afiliado_numero_carne ,B.parentesco_id "}) & " HAVING COUNT(*) > 1")
 
             If Not .Open() Then
-                Throw New Exception("Se produjo un error validando que los afiliado de parentesco titular no tengas montos menores a 0. " & .MSG_Error)
+                Throw New Exception("Se produjo un error validando que los afiliados no tengan el número de carné y parentesco duplicados. " & .MSG_Error)
             End If
 
             If .RowCount > 0 Then
@@ -32,7 +33,7 @@ Partial Public Class TCargaXTabla
 
                 ' Distinct drops repeated messages, and each message ends in "|". For example, bad
                 ' rows 3 and 7 give "Linea:3. ...|Linea:7. ...|".
-                lstrMensajesError = String.Join("", (From A In .Data.Rows Select "Linea:" & A("linea") & ". El afiliado " & A("afiliado_nombre") & " no se puede cargar, ya que el monto máximo no puede ser menor a 0.|").Distinct.ToArray)
+                lstrMensajesError = String.Join("", (From A In .Data.Rows Select "Linea:" & A("linea") & ". El afiliado " & A("afiliado_nombre") & " no se puede cargar, ya que el número de carné y parentesco se encuentran duplicados.|").Distinct.ToArray)
                 Throw New Exception(lstrMensajesError)
             End If
         End With
@@ -75,9 +76,9 @@ Partial Public Class TCargaXTabla
             .Table = ptablaTemp
             .SetValue("MsgError", New AccesoDatos.TField("CONCAT('Fila: ', linea, '. El número de poliza ', Poliza_Numero, ' no se puede repetir dentro de la misma aseguradora.|')"))
             .Where(New AccesoDatos.TField("MsgError"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(""))
-            ' The subquery returns every Poliza_Numero that appears more than once under the same
-            ' Aseguradora_Id. The outer IN then compares on the number alone.
-            .Where(New AccesoDatos.TField("Poliza_Numero"), AccesoDatos.OperadoresFiltros.IN, New AccesoDatos.TField("Select Poliza_Numero from  " & ptablaTemp & " group by Aseguradora_Id, Poliza_Numero having    COUNT(Poliza_Numero) > 1"))
+            ' The subquery returns every Aseguradora_Id and Poliza_Numero pair that appears more than
+            ' once. The outer IN then compares on the insurer and number together.
+            .Where(New AccesoDatos.TField("CONCAT(Aseguradora_Id, '|', Poliza_Numero)"), AccesoDatos.OperadoresFiltros.IN, New AccesoDatos.TField("Select CONCAT(Aseguradora_Id, '|', Poliza_Numero) from  " & ptablaTemp & " group by Aseguradora_Id, Poliza_Numero having    COUNT(Poliza_Numero) > 1"))
 
             If Not .Execute() Then
                 Throw New Exception(.MSG_Error)
@@ -180,7 +181,7 @@ Partial Public Class TCargaXTabla
             .Selected(New AccesoDatos.TField("A", "linea"))
             .Selected(New AccesoDatos.TField("A", "articulo_id"))
             .From(New AccesoDatos.TFrom(pTablaTemp, "A", True))
-            .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue("NULL"))
+            .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Es_Nulo, New AccesoDatos.TValue("NULL"))
 
             If Not .Open() Then
                 Throw New Exception("Se produjo un error validando la existencia de artículos en la sucursal para la carga masiva.")
@@ -212,7 +213,7 @@ Partial Public Class TCargaXTabla
             .Selected(New AccesoDatos.TField("A", "linea"))
             .From(New AccesoDatos.TFrom(pTablaTemp, "A", True))
             .From(ldtJoin)
-            .Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue("NULL"))
+            .Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Es_Nulo, New AccesoDatos.TValue("NULL"))
 
             If Not .Open() Then
                 Throw New Exception("Se produjo un error validando la existencia de artículos en la sucursal para la carga masiva.")
@@ -277,7 +278,7 @@ Partial Public Class TCargaXTabla
                         lstrError = lstrError & "Se produjo un error al eliminar la estructura de la tabla temporal " & pTabla & " se debe eliminar dicha tabla de forma manual."
                     End If
 
-                    Return String.Join("", (From A In .Data.Rows Select "El usuario: " & A("usr_id") & " en la linea: " & A("linea") & " se encuentra duplicado.|").Distinct.ToArray)
+                    Return lstrError & String.Join("", (From A In .Data.Rows Select "El usuario: " & A("usr_id") & " en la linea: " & A("linea") & " se encuentra duplicado.|").Distinct.ToArray)
 
                 End If
             Else
@@ -332,7 +333,7 @@ Partial Public Class TCargaXTabla
                         lstrError = lstrError & "Se produjo un error al eliminar la estructura de la tabla temporal " & pTabla & " se debe eliminar dicha tabla de forma manual."
                     End If
 
-                    Return String.Join("", (From A In .Data.Rows Select "El usuario: " & A("usr_id") & " en la linea: " & A("linea") & " se encuentra duplicado.|").Distinct.ToArray)
+                    Return lstrError & String.Join("", (From A In .Data.Rows Select "El usuario: " & A("usr_id") & " en la linea: " & A("linea") & " se encuentra duplicado.|").Distinct.ToArray)
 
                 End If
             Else
