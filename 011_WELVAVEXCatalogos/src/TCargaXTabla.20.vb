@@ -40,7 +40,7 @@ Partial Public Class TCargaXTabla
                         Dim vTablaDependencia As String = vDr("Tabla")
                         vEvaluar = True
                         If vEvaluar = True Then
-                            Dim vJoin As New TJoin(TTipoJoin.Interno, vDr("Tabla"), "B", True)
+                            Dim vJoin As New TJoin(TTipoJoin.Izquierdo, vDr("Tabla"), "B", True)
                             For Each p In vLlaves
                                 vJoin.Where(New TField("A", p), OperadoresFiltros.Igual, New TField("B", p))
                             Next
@@ -53,14 +53,14 @@ Partial Public Class TCargaXTabla
                                 .From(New TFrom(pTablaTemp, "A", True))
                                 .From(vJoin)
                                 For Each p In vLlaves
-                                    ' For the Seg_Usuario login the filter is Nulo instead of
-                                    ' NoNulo, and the message below drops the "no", so a hit on
+                                    ' For the Seg_Usuario login the filter is NoNulo instead of
+                                    ' Nulo, and the message below drops the "no", so a hit on
                                     ' this key is reported as a login that already exists rather
                                     ' than a missing one.
                                     If vDr("Tabla") = "Seg_Usuario" And p = "Usuario_Login" Then
-                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
-                                    Else
                                         .Where(New TField("B", p), OperadoresFiltros.NoNulo, New TValue("NULL"))
+                                    Else
+                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
                                     End If
                                 Next
 
@@ -192,7 +192,7 @@ Partial Public Class TCargaXTabla
                         Dim vTablaDependencia As String = vDr("Tabla")
                         vEvaluar = True
                         If vEvaluar = True Then
-                            Dim vJoin As New TJoin(TTipoJoin.Interno, vDr("Tabla"), "B", True)
+                            Dim vJoin As New TJoin(TTipoJoin.Izquierdo, vDr("Tabla"), "B", True)
                             For Each p In vLlaves
                                 vJoin.Where(New TField("A", p), OperadoresFiltros.Igual, New TField("B", p))
                             Next
@@ -206,7 +206,7 @@ Partial Public Class TCargaXTabla
                                     If vDr("Tabla") = "Seg_Usuario" And p = "Usuario_Login" Then
                                         .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
                                     Else
-                                        .Where(New TField("B", p), OperadoresFiltros.NoNulo, New TValue("NULL"))
+                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
                                     End If
                                 Next
 
