@@ -299,12 +299,12 @@ Partial Public Class TCargaXTabla
 
             Dim HayErroresA = Drop_Tabla_Temporal_Carga_Masiva(Me._Transaccion.Conexion.StringDeConexion, pTablaTempCarMasA)
             If Not HayErroresA Then
-                Throw New Exception("Se produjo un error al eliminar la estructura de la tabla temporal " & pTablaTempCarMasA & " se debe eliminar dicha tabla de forma manual.")
+                MsgError &= "|Se produjo un error al eliminar la estructura de la tabla temporal " & pTablaTempCarMasA & " se debe eliminar dicha tabla de forma manual."
             End If
 
             Dim HayErroresAp = Drop_Tabla_Temporal_Carga_Masiva(Me._Transaccion.Conexion.StringDeConexion, pTablaTempCarMasArtProvAg)
             If Not HayErroresAp Then
-                Throw New Exception("Se produjo un error al eliminar la estructura de la tabla temporal " & pTablaTempCarMasArtProvAg & " se debe eliminar dicha tabla de forma manual.")
+                MsgError &= "|Se produjo un error al eliminar la estructura de la tabla temporal " & pTablaTempCarMasArtProvAg & " se debe eliminar dicha tabla de forma manual."
             End If
 
             ' The message is saved, kept in _MsgError and returned, so callers may read either.
