@@ -109,10 +109,11 @@ Partial Public Class TCargaXTabla
 
                         'Validar que cumpla con todas las reglas definidas a la columna...
                         For Each X As DataRow In .Data.Rows
-                            ' A NULL default value or length throws an InvalidCastException in
-                            ' CType, which the Catch below turns into the returned message.
+                            ' A NULL length throws an InvalidCastException in CType, which the
+                            ' Catch below turns into the returned message. A NULL default value is
+                            ' passed as Nothing.
                             Validar_TipoDato_Longitud_ValorXDefecto(CType(X("columna_nombre_tabla"), String), CType(X("columna_tipo"), String), CType(X("columna_largo"), Integer), _
-                                                                    CType(X("columna_valorxdefecto"), String), TablaTemporal, 0)
+                                                                    If(IsDBNull(X("columna_valorxdefecto")), Nothing, CType(X("columna_valorxdefecto"), String)), TablaTemporal, 0)
                         Next
 
                         Dim QErr As New TQuery(_Transaccion.Conexion)
@@ -285,10 +286,10 @@ Partial Public Class TCargaXTabla
 
                         'Validar que cumpla con todas las reglas definidas a la columna...
                         For Each X As DataRow In .Data.Rows
-                            ' A NULL default value or length fails the CType cast and ends in the
-                            ' Catch.
+                            ' A NULL length fails the CType cast and ends in the Catch. A NULL
+                            ' default value is passed as Nothing.
                             Validar_TipoDato_Longitud_ValorXDefecto(CType(X("columna_nombre_tabla"), String), CType(X("columna_tipo"), String), CType(X("columna_largo"), Integer), _
-                                                                    CType(X("columna_valorxdefecto"), String), TablaTemporal, 0)
+                                                                    If(IsDBNull(X("columna_valorxdefecto")), Nothing, CType(X("columna_valorxdefecto"), String)), TablaTemporal, 0)
                         Next
 
                         Dim QErr As New TQuery(_Transaccion.Conexion)
