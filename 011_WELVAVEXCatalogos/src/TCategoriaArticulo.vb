@@ -321,10 +321,10 @@ Public Class TCategoriaArticulo
                         Select New TRegCategoriaArticulo With {
                             .Categoria_Id = A("Id"),
                             .Nombre = A("Nombre"),
-                            .Etiqueta_Titulo = A("EtiquetaTitulo"),
-                            .Meta_Descripcion = A("MetaDescripcion"),
-                            .Imagen_Path_Encabezado = A("ImagenEncabezado"),
-                            .Imagen_Path_Menu = A("ImagenMenu")
+                            .Etiqueta_Titulo = IIf(IsDBNull(A("EtiquetaTitulo")) = False, A("EtiquetaTitulo"), ""),
+                            .Meta_Descripcion = IIf(IsDBNull(A("MetaDescripcion")) = False, A("MetaDescripcion"), ""),
+                            .Imagen_Path_Encabezado = IIf(IsDBNull(A("ImagenEncabezado")) = False, A("ImagenEncabezado"), ""),
+                            .Imagen_Path_Menu = IIf(IsDBNull(A("ImagenMenu")) = False, A("ImagenMenu"), "")
                         }).ToList()
 
             Else
@@ -462,9 +462,9 @@ Public Class TCategoriaArticulo
                                 Select New TRegCategoriaArticulo With {
                                     .Categoria_Id = A("CategoriaId"),
                                     .Nombre = A("CategoriaNombre"),
-                                    .SubCategoria_Id = A("SubCategoria"),
-                                    .SubCategoriaNombre = A("SubNombre"),
-                                    .ConsecutivoSubCategoria = A("ConsecutivoSubCategoria")
+                                    .SubCategoria_Id = IIf(IsDBNull(A("SubCategoria")) = False, A("SubCategoria"), Nothing),
+                                    .SubCategoriaNombre = IIf(IsDBNull(A("SubNombre")) = False, A("SubNombre"), ""),
+                                    .ConsecutivoSubCategoria = IIf(IsDBNull(A("ConsecutivoSubCategoria")) = False, A("ConsecutivoSubCategoria"), Nothing)
                                 }).ToList()
 
                     Case 3
@@ -472,12 +472,12 @@ Public Class TCategoriaArticulo
                                 Select New TRegCategoriaArticulo With {
                                     .Categoria_Id = A("CategoriaId"),
                                     .Nombre = A("CategoriaNombre"),
-                                    .SubCategoria_Id = A("SubCategoria"),
-                                    .SubCategoriaNombre = A("SubNombre"),
-                                    .ConsecutivoSubCategoria = A("ConsecutivoSubCategoria"),
-                                    .SubCategoria2_Id = A("SubCategoria2"),
-                                    .SubCategoria2Nombre = A("SubNombre2"),
-                                    .ConsecutivoSubCategoria2 = A("ConsecutivoSub2")
+                                    .SubCategoria_Id = IIf(IsDBNull(A("SubCategoria")) = False, A("SubCategoria"), Nothing),
+                                    .SubCategoriaNombre = IIf(IsDBNull(A("SubNombre")) = False, A("SubNombre"), ""),
+                                    .ConsecutivoSubCategoria = IIf(IsDBNull(A("ConsecutivoSubCategoria")) = False, A("ConsecutivoSubCategoria"), Nothing),
+                                    .SubCategoria2_Id = IIf(IsDBNull(A("SubCategoria2")) = False, A("SubCategoria2"), Nothing),
+                                    .SubCategoria2Nombre = IIf(IsDBNull(A("SubNombre2")) = False, A("SubNombre2"), ""),
+                                    .ConsecutivoSubCategoria2 = IIf(IsDBNull(A("ConsecutivoSub2")) = False, A("ConsecutivoSub2"), Nothing)
                                 }).ToList()
 
                     Case 4
@@ -486,15 +486,15 @@ Public Class TCategoriaArticulo
                                 Select New TRegCategoriaArticulo With {
                                     .Categoria_Id = A("CategoriaId"),
                                     .Nombre = A("CategoriaNombre"),
-                                    .SubCategoria_Id = A("SubCategoria"),
-                                    .SubCategoriaNombre = A("SubNombre"),
-                                    .ConsecutivoSubCategoria = A("ConsecutivoSubCategoria"),
-                                    .SubCategoria2_Id = A("SubCategoria2"),
-                                    .SubCategoria2Nombre = A("SubNombre2"),
-                                    .ConsecutivoSubCategoria2 = A("ConsecutivoSub2"),
-                                    .SubCategoria3_Id = A("SubCategoria3"),
-                                    .SubCategoria3Nombre = A("SubNombre3"),
-                                    .ConsecutivoSubCategoria3 = A("ConsecutivoSub3")
+                                    .SubCategoria_Id = IIf(IsDBNull(A("SubCategoria")) = False, A("SubCategoria"), Nothing),
+                                    .SubCategoriaNombre = IIf(IsDBNull(A("SubNombre")) = False, A("SubNombre"), ""),
+                                    .ConsecutivoSubCategoria = IIf(IsDBNull(A("ConsecutivoSubCategoria")) = False, A("ConsecutivoSubCategoria"), Nothing),
+                                    .SubCategoria2_Id = IIf(IsDBNull(A("SubCategoria2")) = False, A("SubCategoria2"), Nothing),
+                                    .SubCategoria2Nombre = IIf(IsDBNull(A("SubNombre2")) = False, A("SubNombre2"), ""),
+                                    .ConsecutivoSubCategoria2 = IIf(IsDBNull(A("ConsecutivoSub2")) = False, A("ConsecutivoSub2"), Nothing),
+                                    .SubCategoria3_Id = IIf(IsDBNull(A("SubCategoria3")) = False, A("SubCategoria3"), Nothing),
+                                    .SubCategoria3Nombre = IIf(IsDBNull(A("SubNombre3")) = False, A("SubNombre3"), ""),
+                                    .ConsecutivoSubCategoria3 = IIf(IsDBNull(A("ConsecutivoSub3")) = False, A("ConsecutivoSub3"), Nothing)
                                 }).ToList()
 
                     Case 5
@@ -503,18 +503,18 @@ Public Class TCategoriaArticulo
                                 Select New TRegCategoriaArticulo With {
                                     .Categoria_Id = A("CategoriaId"),
                                     .Nombre = A("CategoriaNombre"),
-                                    .SubCategoria_Id = A("SubCategoria"),
-                                    .SubCategoriaNombre = A("SubNombre"),
-                                    .ConsecutivoSubCategoria = A("ConsecutivoSubCategoria"),
-                                    .SubCategoria2_Id = A("SubCategoria2"),
-                                    .SubCategoria2Nombre = A("SubNombre2"),
-                                    .ConsecutivoSubCategoria2 = A("ConsecutivoSub2"),
-                                    .SubCategoria3_Id = A("SubCategoria3"),
-                                    .SubCategoria3Nombre = A("SubNombre3"),
-                                    .ConsecutivoSubCategoria3 = A("ConsecutivoSub3"),
-                                    .SubCategoria4_Id = A("SubCategoria4"),
-                                    .SubCategoria4Nombre = A("SubNombre4"),
-                                    .ConsecutivoSubCategoria4 = A("ConsecutivoSub4")
+                                    .SubCategoria_Id = IIf(IsDBNull(A("SubCategoria")) = False, A("SubCategoria"), Nothing),
+                                    .SubCategoriaNombre = IIf(IsDBNull(A("SubNombre")) = False, A("SubNombre"), ""),
+                                    .ConsecutivoSubCategoria = IIf(IsDBNull(A("ConsecutivoSubCategoria")) = False, A("ConsecutivoSubCategoria"), Nothing),
+                                    .SubCategoria2_Id = IIf(IsDBNull(A("SubCategoria2")) = False, A("SubCategoria2"), Nothing),
+                                    .SubCategoria2Nombre = IIf(IsDBNull(A("SubNombre2")) = False, A("SubNombre2"), ""),
+                                    .ConsecutivoSubCategoria2 = IIf(IsDBNull(A("ConsecutivoSub2")) = False, A("ConsecutivoSub2"), Nothing),
+                                    .SubCategoria3_Id = IIf(IsDBNull(A("SubCategoria3")) = False, A("SubCategoria3"), Nothing),
+                                    .SubCategoria3Nombre = IIf(IsDBNull(A("SubNombre3")) = False, A("SubNombre3"), ""),
+                                    .ConsecutivoSubCategoria3 = IIf(IsDBNull(A("ConsecutivoSub3")) = False, A("ConsecutivoSub3"), Nothing),
+                                    .SubCategoria4_Id = IIf(IsDBNull(A("SubCategoria4")) = False, A("SubCategoria4"), Nothing),
+                                    .SubCategoria4Nombre = IIf(IsDBNull(A("SubNombre4")) = False, A("SubNombre4"), ""),
+                                    .ConsecutivoSubCategoria4 = IIf(IsDBNull(A("ConsecutivoSub4")) = False, A("ConsecutivoSub4"), Nothing)
                                 }).ToList()
 
 
