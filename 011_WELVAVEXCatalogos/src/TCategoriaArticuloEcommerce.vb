@@ -255,8 +255,8 @@ Public Class TCategoriaArticuloEcommerce
                 Return 1
             End If
         Else
-            ' When the query cannot open, 1 is returned as well.
-            Return 1
+            ' When the query cannot open, the error is raised so the insert fails and is logged.
+            Throw New Exception(sql.MSG_Error)
         End If
 
     End Function
