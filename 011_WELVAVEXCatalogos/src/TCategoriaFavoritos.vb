@@ -339,6 +339,7 @@ Public Class TCategoriaFavoritos
                     If .RowCount > 0 Then
                         Categoria_Orden = CInt(.Data.Rows(0)("Categoria_Orden"))
                         Categoria_OrdenAnterior = Categoria_Orden - 1
+                        If Categoria_OrdenAnterior < 1 Then Return True
                         Dim update As New TUpdate(_Transaccion.Conexion)
                         With update
                             .Table = "PV_Favoritos_Categorias"
@@ -544,6 +545,7 @@ Public Class TCategoriaFavoritos
                     If .RowCount > 0 Then
                         Categoria_Orden = CInt(.Data.Rows(0)("Categoria_Orden"))
                         Categoria_OrdenSiguente = Categoria_Orden + 1
+                        If Categoria_OrdenSiguente >= GetNext_Identity() Then Return True
                         Dim update As New TUpdate(_Transaccion.Conexion)
                         With update
                             .Table = "PV_Favoritos_Categorias"
