@@ -110,7 +110,7 @@ Public Class TCediTipoInterfaz
             If Param.Empresa <> 0 Then
                 Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             End If
-            If Param.Id_String <> 0 Then
+            If Param.Id_String <> "" AndAlso Param.Id_String <> "0" Then
                 Sql.Where(New TField("A", "Interfaz_Id"), OperadoresFiltros.Igual, New TValue(Param.Id_String))
             End If
             Sql.OrdenBy(New TField("A", "Interfaz_Fec_Actualizacion"), TipoOrden.Desc)
