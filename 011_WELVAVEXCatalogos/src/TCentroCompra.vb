@@ -257,6 +257,8 @@ Public Class TCentroCompra : Inherits TManagerTable
                     Next
 
                 End If
+            Else
+                Return False
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
@@ -264,8 +266,8 @@ Public Class TCentroCompra : Inherits TManagerTable
             Return False
         End Try
 
-        ' True is returned even when ObtenerNiveles returned False or a row's query failed.
-        ' Only an exception outside the loop gives False.
+        ' True is returned even when a row's query failed.
+        ' Only a failed ObtenerNiveles or an exception outside the loop gives False.
         Return True
 
     End Function
@@ -312,10 +314,10 @@ Public Class TCentroCompra : Inherits TManagerTable
                     Guardar_Q.Into("CC_Id", New TValue(Fila("CC_Id")))
                     Guardar_Q.Into("CC_Fec_Actualizacion", New TValue(Now()))
 
-                    ' A failed row is logged and skipped. The method still returns True after
-                    ' the loop.
+                    ' A failed row is turned into an exception. The method then returns
+                    ' False.
                     If Not Guardar_Q.Execute Then
-                        Save_Msg(Me, Guardar_Q.MSG_Error, "SalvarSucursalesXCC")
+                        Throw New Exception(Guardar_Q.MSG_Error)
                     End If
                 Next
 
@@ -509,8 +511,8 @@ Public Class TCentroCompra : Inherits TManagerTable
                 Return CLng(Max_Q.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            ' A failed query raises an error, so no id is produced.
+            Throw New Exception(Max_Q.MSG_Error)
         End If
 
     End Function
