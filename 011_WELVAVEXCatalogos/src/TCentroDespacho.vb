@@ -409,8 +409,8 @@ Public Class TCentroDespacho
                 End If
 
             Else
-                ' A failed query also gives 1 and does not report an error.
-                GetNext_Identity = 1
+                ' A failed query raises its error to the caller.
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
@@ -445,6 +445,7 @@ Public Class TCentroDespacho
                 End If
             Else
                 QRelacionada = Nothing
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
