@@ -236,7 +236,8 @@ Public Class TChofer
                              Select New WELVAVEX.AccesoTablas.TRegChofer With {
                              .Chofer_Id = A("Id"),
                              .Nombre = A("Nombre"),
-                             .Chofer_Identificacion = A("Identificación")
+                             .Chofer_Identificacion = A("Identificación"),
+                             .Suc_Id = A("SucId")
                              }).ToList()
             Else
                 ' Raising here sends the query error through the same log path as any other
@@ -286,7 +287,8 @@ Public Class TChofer
                              Select New WELVAVEX.AccesoTablas.TRegChofer With {
                              .Chofer_Id = A("Id"),
                              .Nombre = A("Nombre"),
-                             .Chofer_Identificacion = A("Identificación")
+                             .Chofer_Identificacion = A("Identificación"),
+                             .Suc_Id = A("SucId")
                              }).ToList()
             Else
                 Throw New Exception(lObjTQuery.MSG_Error)
@@ -337,8 +339,8 @@ Public Class TChofer
                 Return lObjTQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query cannot be opened this also returns 1, not an error.
-            Return 1
+            ' If the query cannot be opened the error is raised to the caller.
+            Throw New Exception(lObjTQuery.MSG_Error)
         End If
     End Function
 
