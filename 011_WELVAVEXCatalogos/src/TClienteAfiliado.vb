@@ -18,12 +18,14 @@ Public Class TClienteAfiliado
     End Property
     ''' <summary>
     ''' Tries an update first, so an existing key is updated and set back to "A" instead of
-    ''' duplicated. Modify returns False both when no row matched and when it failed, and either
-    ''' case falls through to a fresh insert.
+    ''' duplicated. Modify returns False both when no row matched and when it failed; only the
+    ''' no-match case, which leaves _MsgError empty, falls through to a fresh insert.
     ''' </summary>
     Public Overrides Function Insert() As Boolean
         Try
+            _MsgError = ""
             If Modify() Then Return True
+            If _MsgError <> "" Then Return False
 
             Dim pComando As New TInsert(_Transaccion.Conexion)
             ' The caller's Afiliado_Id is used only by the Modify attempt. A new row always
@@ -400,8 +402,8 @@ Public Class TClienteAfiliado
                 Return PQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, not an error.
-            Return 1
+            ' A failed query is raised as an error instead of handing out a number.
+            Throw New Exception(PQuery.MSG_Error)
         End If
     End Function
 End Class
