@@ -444,6 +444,8 @@ Public Class TClienteFrecuente
                         End Try
                     Next
                 End If
+            Else
+                Return False
             End If
 
             Return True
@@ -624,6 +626,7 @@ Public Class TClienteFrecuente
             Item.Where(New TField("A", "Articulo_Servicio_Externo"), 1, New TValue(1))
 
             If Item.Open Then
+                Me.Clear()
                 Me._Data.Tables.Add(Item.Data)
                 Return True
             Else
@@ -857,7 +860,7 @@ Public Class TClienteFrecuente
     ''' </summary>
     Private Function Asociar_Articulos(ByVal pTipo As Integer, ByVal pFecha_Act As DateTime) As Boolean
         Try
-            Me.Eliminar_Articulos_Asociados()
+            If Not Me.Eliminar_Articulos_Asociados() Then Return False
             Dim Item As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
             Dim Dr As DataRow = Nothing
 
