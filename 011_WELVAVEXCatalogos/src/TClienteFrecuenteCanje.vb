@@ -271,7 +271,7 @@ Public Class TClienteFrecuenteCanje
             _Cols.CF_Id = .Item("CF_Id")
             _Cols.Articulo_Canje_Id = .Item("Articulo_Canje_Id")
             _Cols.Canje_Puntos = .Item("Articulo_Canje_Puntos")
-            _Cols.Canje_Monto = .Item("Articulo_Monto")
+            _Cols.Canje_Monto = .Item("Articulo_Canje_Monto")
             _Cols.Canje_Disponible = .Item("Articulo_Canje_Disponible")
         End With
     End Sub
