@@ -274,7 +274,9 @@ Public Class TClienteTarjeta
                     _Cols.Codigo = rowTarjeta("Tarjeta_Codigo")
                     _Cols.Fec_Ult_Actualizacion = Now
 
-                    Asociar_Nuevas_Tarjetas()
+                    If Not Asociar_Nuevas_Tarjetas() Then
+                        Return False
+                    End If
                 Next
 
                 Return True
@@ -331,6 +333,7 @@ Public Class TClienteTarjeta
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then
+                    _Cols.Tarjeta_Detalle_Id = _Query.Data.Rows(0)("Tarjeta_Detalle_Id")
                     Return True
                 Else
                     Return False
