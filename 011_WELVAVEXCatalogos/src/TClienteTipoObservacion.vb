@@ -338,6 +338,10 @@ Public Class TClienteTipoObservacion
                 Else
                     Return -1
                 End If
+            Else
+                MENSAJES.Save_Msg(Me, Qry.MSG_Error, "Obtener_Grupo")
+                Me._MsgError = Qry.MSG_Error
+                Return -1
             End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
