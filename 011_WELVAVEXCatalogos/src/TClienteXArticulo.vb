@@ -60,7 +60,13 @@ Public Class TClienteXArticulo
             U.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             U.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
             U.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_id))
-            Return True
+            If U.Execute Then
+                Return True
+            Else
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, U.MSG_Error, "Modify")
+                _MsgError = U.MSG_Error
+                Return False
+            End If
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
