@@ -279,6 +279,7 @@ Public Class TCodigoArea : Inherits TManagerTable
                'Datos
                Retorno = (From A As Object In cmd.Data.Rows
                       Select New TRegCodigoArea With {
+                         .Emp_Id = A("Emp_Id"),
                          .Codigo_Id = A("Codigo_Id"),
                          .Codigo_Nombre_Pais = A("Codigo_Nombre_Pais"),
                          .Codigo_Defecto = A("Codigo_Defecto"),
@@ -327,7 +328,7 @@ Public Class TCodigoArea : Inherits TManagerTable
       With Cmd
          .Selected(New TMax(New TField("A", "Codigo_Id"), "Maximo"))
          .From(New TFrom("Codigo_Area", "A", True))
-         .Where(New TField("Codigo_Id"), , (New TValue(Me._Cols.Codigo_Id)))
+         .Where(New TField("Emp_Id"), , (New TValue(Me._Cols.Emp_Id)))
          If .Open Then
             If IsDBNull(Cmd.Data.Rows(0).Item("Maximo")) Then
                Return 1
