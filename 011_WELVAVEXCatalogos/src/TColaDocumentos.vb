@@ -578,6 +578,9 @@ Public Class TColaDocumentos
                         Sql_Union.Data.TableName = "Impuestos"
                         _Data.Tables.Add(Sql_Union.Data)
                     Else
+                        Sql.Clear()
+                        Sql_Servicios.Clear()
+                        Sql_Union = New TUnion(pTransaccion.Conexion)
                         Consultar_Impuestos_Factura(Sql, "Factura_Detalle_Impuestos", pData("Emp_Id"), pData("Suc_Id"), pData("Caja_Id"), pTipoDoc_Id, pFactura_Id, pCadena_Id)
                         Sql_Union.AddSql(Sql)
 
@@ -586,9 +589,11 @@ Public Class TColaDocumentos
                             Sql_Union.AddSql(Sql_Servicios)
                         End If
 
-                        If Sql_Union.RowCount > 0 Then
-                            Sql_Union.Data.TableName = "Impuestos"
-                            _Data.Tables.Add(Sql_Union.Data)
+                        If Sql_Union.Open Then
+                            If Sql_Union.RowCount > 0 Then
+                                Sql_Union.Data.TableName = "Impuestos"
+                                _Data.Tables.Add(Sql_Union.Data)
+                            End If
                         Else
                             _Msg_Error = Sql_Union.MSG_Error
                             Return False
@@ -638,6 +643,7 @@ Public Class TColaDocumentos
             Dim Sql As New TQuery(pTransaccion.Conexion)
 
             Consultar_Servicios(Sql, "Ticket_Detalle_Servicio", pData("Emp_Id"), pData("Suc_Id"), pTipoDoc_Id, pFactura_Id)
+            Sql.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(pData("Caja_Id")))
 
             If Sql.Open Then
                 If Sql.RowCount > 0 Then
@@ -646,6 +652,7 @@ Public Class TColaDocumentos
                 Else
                     Sql.Clear()
                     Consultar_Servicios(Sql, "Factura_Detalle_Servicio", pData("Emp_Id"), pData("Suc_Id"), pTipoDoc_Id, pFactura_Id)
+                    Sql.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(pData("Caja_Id")))
 
                     If Sql.Open Then
                         If Sql.RowCount > 0 Then
