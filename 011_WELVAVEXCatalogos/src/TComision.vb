@@ -263,6 +263,7 @@ Public Class TComision
             Dim Del As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
             'Borra sucursales
             Del.Table = "COMI_Comision_x_Sucursal"
+            Del.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
             Del.Where(New TField("Comision_Id"), Opera.Igual, New TValue(pComision_Id))
             If Not Del.Execute() Then
                 Throw New Exception(Del.MSG_Error)
@@ -319,7 +320,6 @@ Public Class TComision
                 Else
                     _Eof = True
                     _MsgError = "No hay datos"
-                    _Cols.Initialize()
                     Return False
                 End If
             Else
