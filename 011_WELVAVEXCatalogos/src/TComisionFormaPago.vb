@@ -24,7 +24,7 @@ Public Class TComisionFormaPago : Inherits TManagerTable
         Try
             ' The choice between insert and update is made for the whole loaded set by company
             ' alone, not for each payment method. If a company already has any row, every row goes
-            ' down the update path.
+            ' down the update path, which inserts the methods the company does not have yet.
             If Not Existe_FP() Then
                 Return Insertar_FP()
             Else
@@ -293,6 +293,11 @@ Public Class TComisionFormaPago : Inherits TManagerTable
             With New TUpdate(_Transaccion.Conexion)
                 For Each Dr As DataRow In _Data.Tables(0).Rows
 
+                    If Not Existe_FP_Metodo(Dr("Id")) Then
+                        If Not Insertar_FP_Metodo(Dr("Id"), Dr("Porcentaje")) Then Return False
+                        Continue For
+                    End If
+
                     .Table = "Comision_Forma_Pago"
 
                     .SetValue("FP_Porcentaje", New TValue(Dr("Porcentaje")))
@@ -358,6 +363,11 @@ Public Class TComisionFormaPago : Inherits TManagerTable
             With New TUpdate(_Transaccion.Conexion)
                 For Each Dr As TRegComisionFormaPago In pFormasPago
 
+                    If Not Existe_FP_Metodo(Dr.FP_Id) Then
+                        If Not Insertar_FP_Metodo(Dr.FP_Id, Dr.Porcentaje) Then Return False
+                        Continue For
+                    End If
+
                     .Table = "Comision_Forma_Pago"
 
                     .SetValue("FP_Porcentaje", New TValue(Dr.Porcentaje))
@@ -383,6 +393,31 @@ Public Class TComisionFormaPago : Inherits TManagerTable
             _MsgError = ex.Message
             Return False
         End Try
+    End Function
+
+    Private Function Existe_FP_Metodo(pFP_Id As Object) As Boolean
+        With New TQuery(_Transaccion.Conexion)
+            .Selected(New TField("A", "FP_Id", "Id"))
+            .From(New TFrom("Comision_Forma_Pago", "A", True))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("A", "FP_Id"), OperadoresFiltros.Igual, New TValue(pFP_Id))
+            If .Open Then Return .RowCount > 0
+            Throw New Exception(.MSG_Error)
+        End With
+    End Function
+
+    Private Function Insertar_FP_Metodo(pFP_Id As Object, pPorcentaje As Object) As Boolean
+        With New TInsert(_Transaccion.Conexion)
+            .Table = "Comision_Forma_Pago"
+            .Into("Emp_Id", New TValue(_Cols.Emp_Id))
+            .Into("FP_Id", New TValue(pFP_Id))
+            .Into("FP_Porcentaje", New TValue(pPorcentaje))
+            .Into("FP_Fec_Actualizacion", New TValue(Now))
+            If .Execute Then Return True
+            Call MENSAJES.Metodos.Save_Msg(Me, .MSG_Error, "Insertar_FP_Metodo")
+            _MsgError = .MSG_Error
+            Return False
+        End With
     End Function
 
 End Class
