@@ -102,6 +102,7 @@ Public Class TComisionRango : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Insert")
             Me._MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
 
         End Try
@@ -288,6 +289,8 @@ Public Class TComisionRango : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                     End If
                 Next
+            Else
+                Throw New Exception(Me._MsgError)
             End If
 
             _Transaccion.Commit()
@@ -402,6 +405,7 @@ Public Class TComisionRango : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
