@@ -236,6 +236,8 @@ Public Class TComisionUtilidad
                         Throw New Exception(Insert.MSG_Error)
                     End If
                 Next
+            Else
+                Throw New Exception(_MsgError)
             End If
 
             _Transaccion.Commit()
@@ -268,7 +270,7 @@ Public Class TComisionUtilidad
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Query.Open Then
-                Result = (From n In DirectCast(Query.Data.Rows, IEnumerable(Of Object))
+                Result = (From n In Query.Data.Rows.Cast(Of System.Data.DataRow)()
                           Let Item = New TRegComisionUtilidad() With {
                               .Rango_Id = n.Item("Rango_Id"),
                               .Categoria_Id = n.Item("Categoria_Id"),
