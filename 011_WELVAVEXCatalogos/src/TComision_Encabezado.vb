@@ -179,6 +179,7 @@ Public Class TComision_Encabezado
                 _MsgError = objQuery.MSG_Error
                 Result = False
                 _Transaccion.RollBack()
+                Return Result
             End If
 
             'Encabezado
@@ -233,13 +234,12 @@ Public Class TComision_Encabezado
                     Record_Load()
                     ' Runs after Record_Load because Carga_Detalle filters on the Emp_Id and
                     ' Comision_Id that Record_Load has just put in _Cols.
+                    Result = True
                     If Carga_Detalle() Then
 
                     Else
                         Result = False
                     End If
-
-                    Result = True
                 Else
                     _Eof = True
                     _MsgError = "No hay datos"
@@ -457,14 +457,14 @@ Public Class TComision_Encabezado
 
         If objQuery.Open Then
             ' MAX over an empty table comes back as DBNull, so the first schedule gets id 1. A
-            ' failed query below also yields 1.
+            ' failed query below raises its error instead.
             If IsDBNull(objQuery.Data.Rows(0).Item("Maximo")) Then
                 Return 1
             Else
                 Return objQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(objQuery.MSG_Error)
         End If
     End Function
     ''' <summary>
