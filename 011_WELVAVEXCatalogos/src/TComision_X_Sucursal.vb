@@ -69,6 +69,7 @@ Public Class TComision_X_Sucursal
             End If
 
         Catch ex As Exception
+            _Transaccion.Rollback()
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
@@ -76,8 +77,8 @@ Public Class TComision_X_Sucursal
     End Function
 
     ''' <summary>
-    ''' The filter has no minimum, so every range of this company, branch and commission gets the
-    ''' same minimum, maximum and percentage.
+    ''' The filter includes the minimum, so only the range of this company, branch and commission
+    ''' with that minimum gets the new maximum and percentage.
     ''' </summary>
     Public Overrides Function Modify() As Boolean
         Try
@@ -90,6 +91,7 @@ Public Class TComision_X_Sucursal
             upd.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
             upd.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
             upd.Where(New TField("Comision_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Comision_Id))
+            upd.Where(New TField("Comision_Rango_Minimo"), OperadoresFiltros.opIgual, New TValue(_Cols.Minimo))
         
             If upd.Execute() = True Then
                 Return True
@@ -259,6 +261,7 @@ Public Class TComision_X_Sucursal
             End If
 
         Catch ex As Exception
+            _Transaccion.Rollback()
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
