@@ -65,6 +65,7 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 Throw New Exception(_MsgError)
             End If
         Catch ex As Exception
+            _Transaccion.Rollback()
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
@@ -270,6 +271,7 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 Throw New Exception(_MsgError)
             End If
         Catch ex As Exception
+            _Transaccion.Rollback()
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
