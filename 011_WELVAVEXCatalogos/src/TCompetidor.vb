@@ -260,9 +260,9 @@ Public Class TCompetidor
                 Return Consulta.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, and inserting that number can then collide with an
+            ' A failed query raises its error, so no number is returned that could collide with an
             ' existing row.
-            Return 1
+            Throw New Exception(Consulta.MSG_Error)
         End If
     End Function
 
