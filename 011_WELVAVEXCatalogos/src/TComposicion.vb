@@ -328,6 +328,10 @@ Public Class TComposicion
             _SQLArt.Where(New TField("A", "Emp_Id"), , New TValue(_Cols.Emp_Id))
             If _SQLArt.Open Then
                 If _SQLArt.RowCount > 0 Then _Compuesto = True
+            Else
+                Save_Msg(Me, _SQLArt.MSG_Error, "Modificar_EsCompuesto")
+                _MsgError = _SQLArt.MSG_Error
+                Return False
             End If
             Dim _oArt As New TArticulo(_Transaccion.Conexion)
             _oArt.Modificar_EsCompuesto(_Cols.Articulo_Id, _Compuesto)
