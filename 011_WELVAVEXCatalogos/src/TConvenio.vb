@@ -65,7 +65,7 @@ Public Class TConvenio
                 ' Reads back the identity the database assigned so that Col.Id refers to the new
                 ' row. If this read fails, Insert still returns True and Id keeps its previous
                 ' value.
-                _query.Selected(New TField("IDENT_CURRENT('Convenio')"))
+                _query.Selected(New TField("@@IDENTITY"))
                 If _query.Open() Then
                     Me._Cols.Id = _query.Data.Rows(0).Item(0)
                 End If
