@@ -51,10 +51,10 @@ Public Class TConvenioAfiliado
                 .Into("Afiliado_Saldo", New TValue(Me._Cols.MontoMaximo))
                 If .Execute() Then
                     With New TQuery(Me._Transaccion.Conexion)
-                        ' IDENT_CURRENT returns the last identity value the database generated
-                        ' for this table. If this read fails, Insert still returns True and
+                        ' @@IDENTITY returns the last identity value generated on this
+                        ' connection's session. If this read fails, Insert still returns True and
                         ' Col.Id keeps its previous value.
-                        .Selected(New TField("IDENT_CURRENT('Convenio_Afiliado')"))
+                        .Selected(New TField("@@IDENTITY"))
                         If .Open Then
                             Me._Cols.Id = .Data.Rows(0).Item(0)
                         End If
@@ -535,15 +535,17 @@ Public Class TConvenioAfiliado
     Public Function Existe_Titular(ByVal pConvenio As Integer, ByVal pNumeroCarne As String) As Boolean
         Try
             With New TQuery(Me._Transaccion.Conexion)
-                .Selected(New TField("A", "Aseguradora_Poliza_Afiliado_Id"))
-                .Selected(New TField("A", "Aseguradora_Poliza_Id"))
+                .Selected(New TField("A", "Convenio_Afiliado_Id"))
+                .Selected(New TField("A", "Convenio_Id"))
+                .Selected(New TField("A", "Afiliado_Numero_Carne"))
                 .Selected(New TField("A", "Afiliado_Nombre"))
                 .Selected(New TField("A", "Afiliado_Identificacion"))
-                .Selected(New TField("A", "Afiliado_Numero_Certificado"))
                 .Selected(New TField("A", "Parentesco_Id"))
                 .Selected(New TField("A", "Afiliado_Activo"))
+                .Selected(New TField("A", "Afiliado_Monto_Maximo"))
+                .Selected(New TField("A", "Afiliado_Saldo"))
 
-                .From(New TFrom("Aseguradora_Poliza_Afiliado", "A", True))
+                .From(New TFrom("Convenio_Afiliado", "A", True))
                 'Valores que lllevan el WHERE
                 .Where(New TField("Convenio_Id"), OperadoresFiltros.Igual, New TValue(pConvenio))
                 .Where(New TField("Afiliado_Numero_Carne"), OperadoresFiltros.Igual, New TValue(pNumeroCarne))
