@@ -37,10 +37,10 @@ Public Class TConvenioXArticulo
                 .Into("ArticuloCon_Fec_Actualizacion", New TValue(Now))
                 If .Execute Then
                     Dim QIdenty As New TQuery(Me._Transaccion.Conexion)
-                    ' Reads the table's last identity value back so Col.Id holds the new row's
+                    ' Reads this session's last identity value back so Col.Id holds the new row's
                     ' number. If this read fails, Insert still returns True and Col.Id keeps its
                     ' previous value.
-                    QIdenty.Selected(New TField("IDENT_CURRENT('Convenio_x_Articulo')"))
+                    QIdenty.Selected(New TField("@@IDENTITY"))
                     If QIdenty.Open Then
                         Me._Cols.Id = CType(QIdenty.Data.Rows(0)(0), Integer)
                     End If
