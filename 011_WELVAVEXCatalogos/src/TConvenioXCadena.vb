@@ -33,9 +33,9 @@ Public Class TConvenioXCadena
 
             If Oinsert.Execute Then
                 Dim oQuery As New TQuery(_Transaccion.Conexion)
-                oQuery.Selected(New TField("IDENT_CURRENT('Convenio_x_Cadena')"))
+                oQuery.Selected(New TField("@@IDENTITY"))
                 If oQuery.Open() Then
-                    ' IDENT_CURRENT returns the table's latest identity value. Insert still
+                    ' @@IDENTITY returns this connection's latest identity value. Insert still
                     ' returns True if this lookup fails, and Id then keeps its previous value.
                     _Cols.Id = oQuery.Data.Rows(0)(0)
                 End If
