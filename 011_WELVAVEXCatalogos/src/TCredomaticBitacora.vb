@@ -137,8 +137,10 @@ Public Class TCredomaticBitacora : Inherits TManagerTable
                     If .RowCount > 0 Then
                         ' With several matches only the first row is used. A null Operacion_Id or
                         ' NumberCard makes the cast throw, which is caught and returns False.
-                        _Cols.Operacion_Id = CInt(lQeryTable.Data.Rows(0)("Operacion_Id"))
-                        _Cols.NumberCard = CStr(lQeryTable.Data.Rows(0)("NumberCard"))
+                        Dim lOperacion_Id As Integer = CInt(lQeryTable.Data.Rows(0)("Operacion_Id"))
+                        Dim lNumberCard As String = CStr(lQeryTable.Data.Rows(0)("NumberCard"))
+                        _Cols.Operacion_Id = lOperacion_Id
+                        _Cols.NumberCard = lNumberCard
                         Return True
                     Else
                         Return False
