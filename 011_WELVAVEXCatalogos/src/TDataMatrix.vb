@@ -500,9 +500,8 @@ Public Class TDataMatrix
     End Function
     ''' <summary>
     ''' Cuts the cleaned text element by element in Orden order and stores each value in _Cols by
-    ''' its identifier. It reads _Texto, _Formato and _Emp_Id as set by Validar_DataMatrix. When the
-    ''' format has no detail rows it returns False without touching _Cols. _Cols is not cleared
-    ''' here, so values from an earlier attempt stay unless overwritten.
+    ''' its identifier. It reads _Texto, _Formato and _Emp_Id as set by Validar_DataMatrix. _Cols is
+    ''' cleared first, so no value from an earlier scan or attempt remains.
     ''' </summary>
     Private Function Validar() As Boolean
         Dim formato_det As List(Of TRegFormatoDatamatrixDetalle) = Nothing
@@ -517,6 +516,7 @@ Public Class TDataMatrix
         Dim caracter As String = "$"
         Dim fecha_expiracion As Date = Now.Date
         Try
+            _Cols = New TRegDataMatrix
             formato_det = Consultar_Formato_DataMatrix(_Formato, _Emp_Id)
 
             If IsNothing(formato_det) Then
@@ -560,7 +560,7 @@ Public Class TDataMatrix
                             Dim finaltxtspliteds = Split(texto_temporal, caracter)
                             If finaltxtspliteds.Length > 0 Then
                                 If Not String.IsNullOrEmpty(finaltxtspliteds(0).Trim) Then
-                                    resultado_temporal = Mid(finaltxtspliteds(0), total_caracteres, Len(finaltxtspliteds(0)))
+                                    resultado_temporal = Mid(finaltxtspliteds(0), total_caracteres + 1, Len(finaltxtspliteds(0)))
                                 Else
                                     resultado_temporal = Mid(finaltxtspliteds(1), total_caracteres, Len(finaltxtspliteds(1)))
                                 End If
