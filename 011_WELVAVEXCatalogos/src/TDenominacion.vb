@@ -54,6 +54,9 @@ Public Class TDenominacion
                         Return False
                     End If
                 End If
+            Else
+                _MsgError = sBusco.MSG_Error
+                Return False
             End If
         Catch ex As Exception
             _MsgError = ex.Message
@@ -228,7 +231,7 @@ Public Class TDenominacion
                 Return sMax.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(sMax.MSG_Error)
         End If
     End Function
 
