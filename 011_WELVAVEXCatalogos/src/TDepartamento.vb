@@ -233,10 +233,10 @@ Public Class TDepartamento
                                       Select New WELVAVEX.AccesoTablas.TRegDepartamento With {
                                           .Depto_Id = CInt(A("Id")),
                                           .Nombre = CStr(A("Nombre")),
-                                          .Etiqueta_Titulo = CStr(A("EtiquetaTitulo")),
-                                          .Meta_Descripcion = CStr(A("MetaDescripcion")),
-                                          .Imagen_Path_Encabezado = CStr(A("ImagenEncabezado")),
-                                          .Imagen_Path_Menu = CStr(A("ImagenMenu"))}).ToList
+                                          .Etiqueta_Titulo = If(IsDBNull(A("EtiquetaTitulo")), "", CStr(A("EtiquetaTitulo"))),
+                                          .Meta_Descripcion = If(IsDBNull(A("MetaDescripcion")), "", CStr(A("MetaDescripcion"))),
+                                          .Imagen_Path_Encabezado = If(IsDBNull(A("ImagenEncabezado")), "", CStr(A("ImagenEncabezado"))),
+                                          .Imagen_Path_Menu = If(IsDBNull(A("ImagenMenu")), "", CStr(A("ImagenMenu")))}).ToList
                 End If
             Else
                 ListaResultado = Nothing
