@@ -239,7 +239,7 @@ Public Class TDepositoEncargado
 
             If Sel.Open Then
                 Resultado = (From A In Sel.Data.Rows
-                             Select New TRegDepositoEncargado With {.Encargado_Id = A("Id"), .Encargado_Nombre = A("Nombre"), .Activo = A("Activo")}).ToList
+                             Select New TRegDepositoEncargado With {.Encargado_Id = A("Id"), .Encargado_Nombre = IIf(Not IsDBNull(A("Nombre")), A("Nombre"), ""), .Activo = IIf(Not IsDBNull(A("Activo")), A("Activo"), False)}).ToList
             Else
                 Throw New Exception(Sel.MSG_Error)
             End If
@@ -270,8 +270,8 @@ Public Class TDepositoEncargado
 
     ''' <summary>
     ''' Gives the next id per company as MAX(Encargado_Id) + 1. For example, a highest id of 7
-    ''' gives 8. A company with no rows gives DBNull, which becomes 1. A failed query also
-    ''' returns 1.
+    ''' gives 8. A company with no rows gives DBNull, which becomes 1. A failed query throws
+    ''' with the query error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Maximo As New TQuery(_Transaccion.Conexion)
@@ -285,7 +285,7 @@ Public Class TDepositoEncargado
                 Return Maximo.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Maximo.MSG_Error)
         End If
     End Function
 
