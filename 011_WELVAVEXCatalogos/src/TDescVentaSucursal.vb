@@ -47,6 +47,7 @@ Public Class TDescVentaSucursal
         Try
             Dim qUpdate As New TUpdate(_Transaccion.Conexion)
             qUpdate.Table = "Descuento_Venta_Sucursal"
+            qUpdate.SetValue("Descuento_Fec_Actualizacion", New TValue(Now))
             qUpdate.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
             qUpdate.Where(New TField("Descuento_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_ID))
             qUpdate.Where(New TField("Suc_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_ID))
@@ -184,7 +185,8 @@ Public Class TDescVentaSucursal
                     ListaDescuento = (From DataRow In qry.Data.Rows
                     Select New TRegDescVenta_Sucursal With {
                         .Emp_ID = DataRow("Emp_ID"),
-                            .Descuento_ID = DataRow("Descuento_ID")
+                            .Descuento_ID = DataRow("Descuento_ID"),
+                            .Suc_ID = DataRow("Suc_ID")
                         }).ToList()
                 End If
             Else
