@@ -710,8 +710,8 @@ Public Class TDescuento
     End Function
 
     ''' <summary>
-    ''' Deletes the article, provider, category and department rows of the current discount using
-    ''' the caller's TDelete. It depends on the caller having created _Bitacora, as Remove does.
+    ''' Deletes the article, provider, category, department and card rows of the current discount
+    ''' using the caller's TDelete. It depends on the caller having created _Bitacora, as Remove does.
     ''' </summary>
     Public Function EliminarDetalleDescuento(ByVal _delete As TDelete) As Boolean
         Try
@@ -757,6 +757,16 @@ Public Class TDescuento
             _delete.Clear()
             _Bitacora.Add("Descuento_Venta_Departamento", _delete.SQL, _Cols.Emp_Id)
 
+            _delete.Table = "Descuento_Venta_Tarjetas"
+            _delete.Where(New TField("Emp_Id"), New TValue(_Cols.Emp_Id))
+            _delete.Where(New TField("Descuento_Id"), New TValue(_Cols.Descuento_Id))
+            If Not _delete.Execute Then
+                _MsgError = _delete.MSG_Error
+                Return False
+            End If
+            _delete.Clear()
+            _Bitacora.Add("Descuento_Venta_Tarjetas", _delete.SQL, _Cols.Emp_Id)
+
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
@@ -795,15 +805,15 @@ Public Class TDescuento
 
             _Fecha_Act = Now
             If Not Modificar_Fecha_Descuento(_Fecha_Act) Then
-                Throw New Exception(_Del.MSG_Error)
+                Throw New Exception(_MsgError)
             End If
             If Not Modificar_Sucursales(_Fecha_Act) Then
-                Throw New Exception(_Del.MSG_Error)
+                Throw New Exception(_MsgError)
             End If
             ' Modificar_Detalle picks its table from _Cols.Tipo_Id, so a loaded discount of a type
-            ' outside 0 to 3 makes the whole removal roll back.
+            ' outside 0 to 3 and 6 makes the whole removal roll back.
             If Not Modificar_Detalle(_Fecha_Act) Then
-                Throw New Exception(_Del.MSG_Error)
+                Throw New Exception(_MsgError)
             End If
 
             _Transaccion.Commit()
@@ -1023,6 +1033,7 @@ Public Class TDescuento
             _Bitacora.From(New TFrom("Descuento_Venta_Cliente", True))
             _Bitacora.Where(New TField("Emp_Id"), New TValue(pEmp_Id))
             _Bitacora.Where(New TField("Descuento_Id"), New TValue(pDescuento))
+            _Bitacora.Where(New TField("Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             If Not _Bitacora.Execute() Then
                 Throw New Exception(_Bitacora.MSG_Error)
@@ -1821,7 +1832,7 @@ Public Class TDescuento
     End Function
 
     ''' <summary>
-    ''' Only types 0 to 3 have a detail table here. Any other Tipo_Id, 6 included, returns False
+    ''' Only types 0 to 3 and 6 have a detail table here. Any other Tipo_Id returns False
     ''' with a message, and every caller turns that into a rollback of its transaction.
     ''' </summary>
     Private Function Modificar_Detalle(ByVal pFecha_Act As Date) As Boolean
@@ -1837,6 +1848,8 @@ Public Class TDescuento
                     _Upd.Table = "Descuento_Venta_Departamento"
                 Case Is = 3 'Proveedor
                     _Upd.Table = "Descuento_Venta_Proveedor"
+                Case Is = 6 'Tarjetas
+                    _Upd.Table = "Descuento_Venta_Tarjetas"
                 ' This branch returns before any statement runs, so nothing is updated for such a
                 ' type.
                 Case Else
@@ -2224,7 +2237,7 @@ Public Class TDescuento
         _Cols.Aplica_Pago_Tarjeta = IIf(Not IsDBNull(row("Descuento_Aplica_Pago_Tarjeta")), row("Descuento_Aplica_Pago_Tarjeta"), False)
         _Cols.Aplica_Cliente = IIf(Not IsDBNull(row("Descuento_Aplica_Cliente")), row("Descuento_Aplica_Cliente"), False)
         _Cols.Precio = IIf(Not IsDBNull(row("Descuento_Precio")), row("Descuento_Precio"), 0)
-        _Cols.Precio_Default = row("Descuento_Precio_Default")
+        _Cols.Precio_Default = IIf(Not IsDBNull(row("Descuento_Precio_Default")), row("Descuento_Precio_Default"), False)
         _Cols.Aplica_Express = IIf(Not IsDBNull(row("Descuento_Aplica_Express")), row("Descuento_Aplica_Express"), False)
         _Cols.Aplica_Automatico = IIf(Not IsDBNull(row("Descuento_Aplica_Automatico")), row("Descuento_Aplica_Automatico"), False)
         _Cols.Monto_Tarjeta = IIf(Not IsDBNull(row("Descuento_Monto_Tarjeta")), row("Descuento_Monto_Tarjeta"), 0)
