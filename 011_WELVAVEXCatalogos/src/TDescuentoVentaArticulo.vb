@@ -90,7 +90,14 @@ Public Class TDescuentoVentaArticulo
 		Try
 			' Loads the stored row so that _Cols.Consecutivo holds its value. The deletion log
 			' entry written below needs it.
-			Call ListKey()
+			Dim vEmp_Id = _Cols.Emp_Id
+			Dim vDescuento_Id = _Cols.Descuento_Id
+			Dim vArticulo_Id = _Cols.Articulo_Id
+			If Not ListKey() Then
+				_Cols.Emp_Id = vEmp_Id
+				_Cols.Descuento_Id = vDescuento_Id
+				_Cols.Articulo_Id = vArticulo_Id
+			End If
 			Dim Tr As New TDelete(_Transaccion.Conexion)
 			With Tr
 				.Table = "Descuento_Venta_Articulo"
