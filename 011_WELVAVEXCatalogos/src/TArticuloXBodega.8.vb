@@ -188,6 +188,8 @@ Partial Public Class TArticuloXBodega
                 ElseIf _Cols.AxB_Posicion_B1_id > 0 And _Cols.AxB_Posicion_B2_id = 0 And _Cols.AxB_Posicion_B3_id = 0 Then
                     LUpdate.Where(New TField("AxB_Posicion_B1_Id "), OperadoresFiltros.Igual, New TValue(_Cols.AxB_Posicion_B1_id))
 
+                Else
+                    Return True
                 End If
 
             End If
