@@ -92,13 +92,12 @@ Public Class TArticuloGaleria
                 End If
 
                 ' The new name is the stored article id, "--", the new gallery id, a dot and the
-                ' text after the first dot. Example: "foto.jpg" for article "A100" with id 57
-                ' becomes "A100--57.jpg". A name with no dot keeps its given form. With more dots,
-                ' only the part between the first and second dot is kept.
+                ' text after the last dot. Example: "foto.jpg" for article "A100" with id 57
+                ' becomes "A100--57.jpg". A name with no dot keeps its given form.
                 qts = _Cols.Nombre.Split("."c)
 
                 If qts.Length > 1 Then
-                    _Cols.Nombre = pArtId & "--" & _Cols.Id.ToString & "." & qts(1)
+                    _Cols.Nombre = pArtId & "--" & _Cols.Id.ToString & "." & qts(qts.Length - 1)
                 End If
 
                 _Modify = New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
