@@ -157,6 +157,72 @@ Public Class ArticuloTests
         Assert.False(vArticulo.Validar_Codigo_Barra("40063813339X0", "GTIN", True))
         Assert.False(vArticulo.Validar_Codigo_Barra("4006381333930", "gtin", True))
     End Sub
+
+    <Fact>
+    Public Sub Posicion_SeAsignaSoloEnLaBodegaYElDepartamentoDelFiltro()
+        Dim vEmpresa = Empresa_Nueva()
+        For Each vFila In {New Object() {"P1", 2, 4}, New Object() {"P2", 5, 4}, New Object() {"P3", 2, 6}}
+            Escalar("Insert Into Articulo_Info (Emp_Id, Articulo_Id, Categoria_Id, Depto_Id) Values (@p0, @p1, 7, @p2)", vEmpresa, vFila(0), vFila(1))
+            Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id) Values (@p0, 3, @p1, @p2)", vEmpresa, vFila(2), vFila(0))
+        Next
+        Dim vBodega As New TArticuloXBodega(Conexion())
+        Assert.True(vBodega.Asigna_Posicion_Articulo("<?xml version=""1.0""?><Filtro><Empresa v=""" & vEmpresa & """/><Sucursales v=""3""/><Bodega v=""4""/>" &
+            "<Departamento v=""2""/><Categoria v=""7""/><OverFlow v=""0""/><X_id v=""1""/><X_nombre v=""Pasillo 1""/></Filtro>"), vBodega.MSG_Error)
+        Assert.Equal("Pasillo 1", Escalar("Select AxB_Posicion_A1 From Articulo_X_Bodega Where Emp_Id = @p0 And Articulo_Id = 'P1'", vEmpresa))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Articulo_X_Bodega Where Emp_Id = @p0 And AxB_Posicion_A1 Is Not Null", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Posicion_RenombrarUnNodo_NoTocaLasDemasPosiciones()
+        Dim vEmpresa = Empresa_Nueva()
+        For Each vFila In {New Object() {"N1", 1}, New Object() {"N2", 2}}
+            Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Posicion_A1_id, AxB_Posicion_A1, AxB_Posicion_B1_id, AxB_Posicion_B1) " &
+                    "Values (@p0, 3, 4, @p1, @p2, 'Pasillo', 9, 'Altillo')", vEmpresa, vFila(0), vFila(1))
+        Next
+        Dim vBodega As New TArticuloXBodega(Conexion())
+        vBodega.Col.Emp_Id = vEmpresa
+        vBodega.Col.Suc_Id = 3
+        vBodega.Col.Bodega_Id = 4
+        vBodega.Col.AxB_Posicion_A1_id = 1
+        vBodega.Col.AxB_Posicion_A1 = "Pasillo uno"
+        Assert.True(vBodega.Actualiza_Posicion_Articulo_Nodo(), vBodega.MSG_Error)
+        Assert.Equal("Pasillo uno", Escalar("Select AxB_Posicion_A1 From Articulo_X_Bodega Where Emp_Id = @p0 And Articulo_Id = 'N1'", vEmpresa))
+        Assert.Equal("Pasillo", Escalar("Select AxB_Posicion_A1 From Articulo_X_Bodega Where Emp_Id = @p0 And Articulo_Id = 'N2'", vEmpresa))
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From Articulo_X_Bodega Where Emp_Id = @p0 And AxB_Posicion_B1_id = 9 And AxB_Posicion_B1 = 'Altillo'", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Imagenes_GuardanSuExtension_YQuedaUnaSolaPrincipal()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vImagen As New TArticuloImagen(Conexion())
+        For Each vFila In {New Object() {"lado.png", False}, New Object() {"frente.v2.jpg", True}, New Object() {"atras.png", False}}
+            vImagen.Col.Emp_Id = vEmpresa
+            vImagen.Col.Articulo_Id = "IMG"
+            vImagen.Col.Path = vFila(0)
+            vImagen.Col.Principal = vFila(1)
+            Assert.True(vImagen.Insert(), vImagen.MSG_Error)
+        Next
+        Assert.Equal("atras--" & vImagen.Col.Imagen_Id & ".png", vImagen.Col.Path)
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Articulo_Imagenes Where Emp_Id = @p0 And Imagen_Path Like 'frente.v2--%.jpg'", vEmpresa)))
+        ' Removing an image that is not the principal one leaves the principal one alone.
+        Assert.True(vImagen.Remove(), vImagen.MSG_Error)
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Articulo_Imagenes Where Emp_Id = @p0 And Imagen_Principal = 1", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Galeria_AsociarImagenes_AgregaLasSeleccionadas()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vIds As New List(Of Integer)
+        For Each vNombre In {"G--1.jpg", "G--2.jpg", "G--3.jpg"}
+            Escalar("Insert Into Articulo_Galeria (Emp_Id, Articulo_Id, Nombre, Principal, Auto_Asocia) Values (@p0, 'G', @p1, 0, 0)", vEmpresa, vNombre)
+            vIds.Add(CInt(Escalar("Select Articulo_Galeria_Id From Articulo_Galeria Where Emp_Id = @p0 And Nombre = @p1", vEmpresa, vNombre)))
+        Next
+        Dim vArticulo As New WELVAVEX.AccesoTablas.TRegArticulo With {.Emp_Id = vEmpresa, .Articulo_Id = "G"}
+        Dim vGaleria As New TArticuloGaleria(Conexion())
+        Assert.True(vGaleria.Asociar_ImagenesyPrincipal(vIds(0), vArticulo, New List(Of TRegArticuloGaleria) From {New TRegArticuloGaleria With {.Id = vIds(1)}}), vGaleria.MSG_Error)
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From Articulo_Imagenes Where Emp_Id = @p0 And Articulo_Id = 'G' And Imagen_Path In ('G--1.jpg', 'G--2.jpg')", vEmpresa)))
+        Assert.Equal("G--1.jpg", Escalar("Select Imagen_Path From Articulo_Imagenes Where Emp_Id = @p0 And Imagen_Principal = 1", vEmpresa))
+    End Sub
 End Class
 
 Public Class CatalogoTests
