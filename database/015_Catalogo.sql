@@ -1,6 +1,6 @@
 -- Tables of the Catalogo services (007 WCFCatalogo, WCFCatalogoAux over 015 TCatalogo and TBancos, which use
 -- the 011 classes), read from the classes' Insert/Modify/ListKey/Record_Load. PV_Alerta: TPVAlerta.Insert reads
--- IDENT_CURRENT('PV_Alerta').
+-- @@IDENTITY.
 CREATE TABLE Banco (
     Emp_Id int NOT NULL,
     Banco_Id int NOT NULL,

@@ -70,9 +70,9 @@ Public Class TDescuentoVentaLaboratorio
                 If .Execute Then
                     Dim _sqlId As New TQuery(_Transaccion.Conexion)
                     ' The key column is not written above, so the database generates it.
-                    ' IDENT_CURRENT returns the last identity value generated for this table,
+                    ' @@IDENTITY returns the last identity value this connection generated,
                     ' and that value becomes the new rule's Id.
-                    _sqlId.Selected(New TField("IDENT_CURRENT('Laboratorio_Descuento_Venta')"))
+                    _sqlId.Selected(New TField("@@IDENTITY"))
                     ' Insert reports success from the INSERT alone. When this lookup fails to
                     ' open, _Cols.Id keeps whatever value it held before the call.
                     If _sqlId.Open() Then _Cols.Id = _sqlId.Data.Rows(0).Item(0)

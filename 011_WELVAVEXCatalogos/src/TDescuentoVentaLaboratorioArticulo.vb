@@ -45,10 +45,10 @@ Public Class TDescuentoVentaLaboratorioArticulo
             pSqlQuery.Into("Laboratorio_Fec_Actualizacion", New AccesoDatos.TValue(Now))
             If pSqlQuery.Execute() Then
                 Dim pQryReturnIdent As New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT is read on the same connection right after the insert to
+                ' @@IDENTITY is read on the same connection right after the insert to
                 ' recover the new key. If this query does not open, Col.Id keeps its old
                 ' value, yet Insert still returns True.
-                pQryReturnIdent.Selected(New TField("IDENT_CURRENT('Laboratorio_Descuento_Venta_Articulo')"))
+                pQryReturnIdent.Selected(New TField("@@IDENTITY"))
                 If pQryReturnIdent.Open Then
                     _Cols.Id = CInt(pQryReturnIdent.Data.Rows(0)(0))
                 End If

@@ -38,9 +38,9 @@ Public Class TDescuentoVentaLaboratorioCadena
 
             If Query.Execute Then
                 Dim Consulta As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT gives the last identity value generated for this table in any
-                ' session. It is read on the same connection right after the insert.
-                Consulta.Selected(New TField("IDENT_CURRENT('Laboratorio_Descuento_Venta_Cadena')"))
+                ' @@IDENTITY gives the last identity value this connection generated. It is read
+                ' on the same connection right after the insert.
+                Consulta.Selected(New TField("@@IDENTITY"))
                 If Consulta.Open Then
                     ' Id is set only if this read succeeds. Insert still returns True when it
                     ' fails, and Id then keeps its previous value.

@@ -53,10 +53,10 @@ Public Class TEmpaque
 
                     Dim qlkey As New TQuery(_Transaccion.Conexion)
                     With qlkey
-                        ' IDENT_CURRENT gives the last identity value generated for the table. It
+                        ' @@IDENTITY gives the last identity value this connection generated. It
                         ' becomes Consecutivo, which together with Emp_Id is the key that ListKey,
                         ' Modify and Remove filter on.
-                        .Selected(New TField("IDENT_CURRENT('INV_Empaque')"))
+                        .Selected(New TField("@@IDENTITY"))
                         If .Open Then
                             _Cols.Consecutivo = .Data.Rows(0)(0)
                         End If

@@ -54,11 +54,10 @@ Public Class TMarcaComercial
 
             If vInsert.Execute Then
                 Dim vSelect As New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT returns the last identity generated for Marca_Comercial in any
-                ' session. The value is copied into _Cols.Id so the caller can go on to set
-                ' logos or branch links. If this query fails to open, Id keeps its old value
-                ' and Insert still returns True.
-                vSelect.Selected(New TField("IDENT_CURRENT('Marca_Comercial')"))
+                ' @@IDENTITY returns the last identity this connection generated. The value is
+                ' copied into _Cols.Id so the caller can go on to set logos or branch links. If
+                ' this query fails to open, Id keeps its old value and Insert still returns True.
+                vSelect.Selected(New TField("@@IDENTITY"))
                 If vSelect.Open Then
                     _Cols.Id = vSelect.Data.Rows(0).Item(0)
                 End If

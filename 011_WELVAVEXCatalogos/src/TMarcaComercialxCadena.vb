@@ -41,10 +41,10 @@ Public Class TMarcaComercialxCadena
             Qy.Into("Fec_Actualizacion", New TValue(Now))
             If Qy.Execute Then
                 Dim iqy As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
-                ' The new key is read with IDENT_CURRENT on the same connection. If this query
+                ' The new key is read with @@IDENTITY on the same connection. If this query
                 ' fails to open, Insert still returns True and _Cols.Id keeps its previous
                 ' value.
-                iqy.Selected(New TField("IDENT_CURRENT('Marca_Comercial_x_Cadena')"))
+                iqy.Selected(New TField("@@IDENTITY"))
                 If iqy.Open Then
                     _Cols.Id = CType(iqy.Data.Rows(0)(0), Integer)
                 End If

@@ -35,7 +35,7 @@ Public Class TMarcaComercialxSucursal : Inherits TManagerTable
                 Dim _Sql As New TQuery(_Transaccion.Conexion)
                 ' Read before Commit so that _Cols.Id holds the new row's key when Insert returns
                 ' True.
-                _Sql.Selected(New TField("IDENT_CURRENT('Marca_Comercial_x_Sucursal')"))
+                _Sql.Selected(New TField("@@IDENTITY"))
                 If _Sql.Open Then
                     _Cols.Id = _Sql.Data.Rows(0).Item(0)
                 End If

@@ -38,9 +38,9 @@ Public Class TMonederoXCadena
             If Cmd.Execute Then
                 Dim qry As New TQuery(_Transaccion.Conexion)
 
-                ' IDENT_CURRENT returns the last identity issued for this table in any
-                ' session, not only for this connection; that value becomes _Cols.Id.
-                qry.Selected(New TField("IDENT_CURRENT('Monedero_Plan_x_Cadena')"))
+                ' @@IDENTITY returns the last identity issued on this connection; that value
+                ' becomes _Cols.Id.
+                qry.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, Id keeps its previous value and Insert still returns
                 ' True, because the row is already written.
                 If qry.Open Then

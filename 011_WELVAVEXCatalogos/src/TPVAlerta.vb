@@ -52,10 +52,10 @@ Public Class TPVAlerta
             sql.Into("PV_Tipo_Alerta_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Tipo_Alerta_Id))
             If sql.Execute() Then
                 Dim object_query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT returns the last identity value generated for PV_Alerta by any
-                ' session or scope. It is read back into Col.Alerta_Id so that articles and
-                ' branches can then be linked to the new alert.
-                object_query.Selected(New WELVAVEX.AccesoDatos.TField("IDENT_CURRENT('PV_Alerta')"))
+                ' @@IDENTITY returns the last identity value this connection generated. It is
+                ' read back into Col.Alerta_Id so that articles and branches can then be linked
+                ' to the new alert.
+                object_query.Selected(New WELVAVEX.AccesoDatos.TField("@@IDENTITY"))
                 ' If this read fails, Insert still returns True and Col.Alerta_Id keeps whatever
                 ' value it held before.
                 If object_query.Open() Then

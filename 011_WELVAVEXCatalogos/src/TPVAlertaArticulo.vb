@@ -63,11 +63,11 @@ Public Class TPVAlertaArticulo
 
             If com.Execute() Then
 
-                ' IDENT_CURRENT returns the last identity generated for PV_Alerta_Articulo in any
-                ' session, so it is read right after the insert to fill _Cols.Id. If this read
-                ' fails, Id keeps its old value and Insert still returns True.
+                ' @@IDENTITY returns the last identity this connection generated, so it is read
+                ' right after the insert to fill _Cols.Id. If this read fails, Id keeps its old
+                ' value and Insert still returns True.
                 Dim ssql As New TQuery(_Transaccion.Conexion)
-                ssql.Selected(New TField("IDENT_CURRENT('PV_Alerta_Articulo')"))
+                ssql.Selected(New TField("@@IDENTITY"))
 
                 If ssql.Open Then
                     _Cols.Id = CInt(ssql.Data.Rows(0).Item(0))

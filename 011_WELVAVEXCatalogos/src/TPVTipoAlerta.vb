@@ -50,11 +50,11 @@ Public Class TPVTipoAlerta
                 _MsgError = Args.MSG_Error
                 Return False
             End If
-            ' IDENT_CURRENT gives the last identity generated for the table. If this query
+            ' @@IDENTITY gives the last identity this connection generated. If this query
             ' does not open, Tipo_Alerta_Id keeps its previous value and Insert still returns
             ' True.
             Dim Q1 As New TQuery(_Transaccion.Conexion)
-            Q1.Selected(New TField("IDENT_CURRENT('PV_Tipo_Alerta')"))
+            Q1.Selected(New TField("@@IDENTITY"))
             If Q1.Open Then
                 _Cols.Tipo_Alerta_Id = CType(Q1.Data.Rows(0)(0), Integer)
             End If

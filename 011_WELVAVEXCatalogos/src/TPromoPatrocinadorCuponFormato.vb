@@ -43,9 +43,8 @@ Public Class TPromoPatrocinadorCuponFormato
             _iQuery.Into("Promocion_Fec_Actualizacion", New TValue(Now))
             If _iQuery.Execute Then
                 Dim _Qid As New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT gives the last identity value generated for this table in any
-                ' session and scope.
-                _Qid.Selected(New TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon_Formato')"))
+                ' @@IDENTITY gives the last identity value this connection generated.
+                _Qid.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, Insert still returns True and _Cols.Id keeps its previous
                 ' value.
                 If _Qid.Open Then

@@ -42,9 +42,8 @@ Public Class TPromoPatrocinadorCuponTipoClienteComercial
 
             If _iQuery.Execute Then
                 Dim _Qid As New TQuery(_Transaccion.Conexion)
-                ' IDENT_CURRENT gives the last identity value generated for this table in any
-                ' session and scope.
-                _Qid.Selected(New TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon_Tipo_Cliente')"))
+                ' @@IDENTITY gives the last identity value this connection generated.
+                _Qid.Selected(New TField("@@IDENTITY"))
                 If _Qid.Open Then
                     _Cols.Id = _Qid.Data.Rows(0).Item(0)
                 End If

@@ -33,10 +33,10 @@ Public Class TPromocionPatrocinadorCuponArticuloCanje
 
             If Query.Execute Then
                 Dim Query2 As New TQuery(_Transaccion.Conexion)
-                ' Reads back the identity SQL Server generated for the table so the caller
+                ' Reads back the identity this connection generated so the caller
                 ' gets the new row's Id. If this read fails, Insert still returns True and
                 ' Col.Id keeps its previous value.
-                Query2.Selected(New TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon_Articulo_Canje')"))
+                Query2.Selected(New TField("@@IDENTITY"))
                 If Query2.Open Then
                     _Cols.Id = Query2.Data.Rows(0)(0)
                 End If
@@ -205,7 +205,7 @@ Public Class TPromocionPatrocinadorCuponMarcaComercial
 
             If Query.Execute Then
                 Dim Query2 As New TQuery(_Transaccion.Conexion)
-                Query2.Selected(New TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon_Marca_Comercial')"))
+                Query2.Selected(New TField("@@IDENTITY"))
                 If Query2.Open Then
                     _Cols.Id = Query2.Data.Rows(0)(0)
                 End If

@@ -76,10 +76,10 @@ Public Class TPromocionPatrocinadorCupon
             Insertar.Into("Promocion_Fec_Actualizacion", New TValue(Now))
 
             If Insertar.Execute Then
-                ' IDENT_CURRENT gives the last identity value generated for this table. It must
+                ' @@IDENTITY gives the last identity value this connection generated. It must
                 ' run after Execute, on the same connection.
                 Dim selectCmd As New TQuery(_Transaccion.Conexion()) 'Toma el ID 
-                selectCmd.Selected(New TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon')"))
+                selectCmd.Selected(New TField("@@IDENTITY"))
                 ' If this read fails, Insert still returns True and Col.Promocion_Id keeps
                 ' whatever value it had before.
                 If selectCmd.Open Then

@@ -36,9 +36,8 @@ Public Class TPromocionPatrocinadorCuponArticulo
 
                 If .Execute Then
                     Dim qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                    ' IDENT_CURRENT reports the last identity value generated for the table by any
-                    ' session, not just by this insert.
-                    qry.Selected(New WELVAVEX.AccesoDatos.TField("IDENT_CURRENT('Promocion_Patrocinador_Cupon_Articulo')"))
+                    ' @@IDENTITY reports the last identity value this connection generated.
+                    qry.Selected(New WELVAVEX.AccesoDatos.TField("@@IDENTITY"))
                     ' If this read fails, Insert still returns True and Col.Id keeps whatever
                     ' value it had before.
                     If qry.Open Then
@@ -252,7 +251,7 @@ Public Class TPromocionPatrocinadorCuponArticulo
     End Sub
 
     Protected Overrides Function GetNext_Identity() As Long
-        ' Insert in this class never calls this. The new row's Id comes from IDENT_CURRENT
+        ' Insert in this class never calls this. The new row's Id comes from @@IDENTITY
         ' instead.
         Return 1
     End Function

@@ -42,11 +42,10 @@ Public Class TEcoAtributo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 If .Execute Then
                     'Asignamos el Identity 
                     Dim _SqlId As New TQuery(_Transaccion.Conexion)
-                    _SqlId.Selected(New TField("IDENT_CURRENT('Eco_Atributo')"))
+                    _SqlId.Selected(New TField("@@IDENTITY"))
                     If _SqlId.Open Then
-                        ' IDENT_CURRENT returns the last identity generated for Eco_Atributo
-                        ' in any session. If this query fails, Id keeps its previous value
-                        ' while Insert still returns True.
+                        ' @@IDENTITY returns the last identity this connection generated. If this
+                        ' query fails, Id keeps its previous value while Insert still returns True.
                         _Cols.Id = _SqlId.Data.Rows(0).Item(0)
                     End If
                     Return True

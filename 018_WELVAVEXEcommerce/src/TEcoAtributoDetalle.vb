@@ -27,9 +27,9 @@ Public Class TEcoAtributoDetalle
             cmd.Into("Fec_Actualizacion", New AccesoDatos.TValue(Now))
             If cmd.Execute Then
                 Dim ConsQ As New AccesoDatos.TQuery(_Transaccion.Conexion)
-                ' Reads the table's latest identity value so Id holds the new row's key. Insert
+                ' Reads this connection's latest identity value so Id holds the new row's key. Insert
                 ' still returns True if this read fails, and Id then keeps its previous value.
-                ConsQ.Selected(New AccesoDatos.TField("IDENT_CURRENT('Eco_Atributo_Detalle')"))
+                ConsQ.Selected(New AccesoDatos.TField("@@IDENTITY"))
                 If ConsQ.Open Then _Cols.Id = ConsQ.Data.Rows(0)(0)
                 Return True
             Else
