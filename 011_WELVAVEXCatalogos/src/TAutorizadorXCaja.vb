@@ -679,8 +679,8 @@ Public Class TAutorizadorXCaja
         End Try
     End Function
     ''' <summary>
-    ''' Returns True only when the lookup opens and finds no row for the five-part key. Any other
-    ''' outcome returns False, and Insert then runs Modify.
+    ''' Returns True only when the lookup opens and finds no row for the five-part key. A row found
+    ''' returns False, and Insert then runs Modify; a failed lookup throws its error.
     ''' </summary>
     Private Function ValidarInsert() As Boolean
         Dim _query As New TQuery(_Transaccion.Conexion)
@@ -699,6 +699,8 @@ Public Class TAutorizadorXCaja
             Else
                 Return False
             End If
+        Else
+            Throw New Exception(_query.MSG_Error)
         End If
     End Function
     ''' <summary>
