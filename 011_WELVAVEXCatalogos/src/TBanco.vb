@@ -317,7 +317,7 @@ Public Class TBanco
     ''' <summary>
     ''' Ids are numbered per company as the highest Banco_Id plus one. For example, existing ids 1,
     ''' 2 and 5 give 6. A company with no banks gets a NULL maximum and returns 1. A failed query
-    ''' also returns 1.
+    ''' throws its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Max As New TQuery(_Transaccion.Conexion)
@@ -332,7 +332,7 @@ Public Class TBanco
                 Return Max.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Max.MSG_Error)
         End If
     End Function
 End Class

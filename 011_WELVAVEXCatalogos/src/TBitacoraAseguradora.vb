@@ -570,7 +570,7 @@ Public Class TBitacoraAseguradora
     Protected Overloads Overrides Function GetNext_Identity() As Long
         ' The next log id is MAX(Bitacora_Id) + 1 over the company only, not per branch or
         ' register. For example, a highest id of 41 gives 42. With no rows, MAX yields NULL and 1
-        ' is returned. A failed query also returns 1.
+        ' is returned. A failed query throws its error.
         Dim _Query As New TQuery(_Transaccion.Conexion)
 
         _Query.Selected(New TMax(New TField("A", "Bitacora_Id"), "Maximo"))
@@ -584,7 +584,7 @@ Public Class TBitacoraAseguradora
                 Return CLng(_Query.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(_Query.MSG_Error)
         End If
     End Function
 

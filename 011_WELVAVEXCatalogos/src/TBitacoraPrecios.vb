@@ -512,7 +512,7 @@ Public Class TBitacoraPrecios
     ''' <summary>
     ''' Ids are numbered per company: the highest Bitacora_Id for _Cols.Emp_Id plus one. For
     ''' example, a maximum of 41 gives 42. A company with no logs gets 1, because MAX returns NULL,
-    ''' and a failed query also gives 1.
+    ''' and a failed query throws its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -526,7 +526,7 @@ Public Class TBitacoraPrecios
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
 
     End Function

@@ -176,7 +176,7 @@ Public Class TCFTarjetaActiva
                 Return CType(Query.Data.Rows(0).Item("Maximo") + 1, Long)
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
