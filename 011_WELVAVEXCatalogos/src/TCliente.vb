@@ -351,6 +351,9 @@ Public Class TCliente
                     End If
                     _Transaccion.Commit()
                 Catch ex As Exception
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
                 End Try
                 Return True
 

@@ -115,8 +115,8 @@ Public Class TMonedaCambio
                 '----------------------------------------------------------
                 _Bitacora.Add("Moneda_Cambio", _Del_.SQL, _Cols.Emp_Id, 0, 0, 0, "")
                 ' The row is already deleted at this point, and the audit entry is saved in its
-                ' own transaction. A failure while saving it is discarded, and Remove still
-                ' returns True.
+                ' own transaction. A failure while saving it is logged and its transaction rolled
+                ' back, and Remove still returns True.
                 Try
                     _Transaccion.BeginTransaction()
                     If Not _Bitacora.Guardar Then
@@ -125,6 +125,9 @@ Public Class TMonedaCambio
                     _Transaccion.Commit()
                     '----------------------------------------------------------
                 Catch ex As Exception
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
                 End Try
 
                 Return True

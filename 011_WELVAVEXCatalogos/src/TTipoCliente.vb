@@ -114,7 +114,9 @@ Public Class TTipoCliente
                         _Transaccion.Commit()
 
                     Catch ex As Exception
-
+                        _Transaccion.RollBack()
+                        MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Remove")
+                        _MsgError = ex.Message
                     End Try
 
                     Return True

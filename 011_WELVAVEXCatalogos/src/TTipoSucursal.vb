@@ -86,8 +86,8 @@ Public Class TTipoSucursal
                 ' The log entry is written only after the delete has run, and it records the
                 ' executed SQL text together with the company number.
                 _Bitacora.Add("Tipo_Sucursal", Inst.SQL, _Cols.Emp_Id, 0, 0, 0, "")
-                ' Any failure while saving the log entry is caught here and ignored, so Remove
-                ' still returns True once the row is gone.
+                ' Any failure while saving the log entry is logged and its transaction rolled back,
+                ' and Remove still returns True once the row is gone.
                 Try
                     ' The transaction is opened after the delete has already run, and the log save
                     ' is its only step.
@@ -95,6 +95,9 @@ Public Class TTipoSucursal
                     If Not _Bitacora.Guardar Then Throw New Exception(_Bitacora.MSG_Error)
                     _Transaccion.Commit()
                 Catch ex As Exception
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
                 End Try
                 Return True
             Else

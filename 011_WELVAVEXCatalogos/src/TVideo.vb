@@ -106,6 +106,9 @@ Public Class TVideo
                     End If
                     _Transaccion.Commit()
                 Catch ex As Exception
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
                 End Try
                 Return True
             Else
