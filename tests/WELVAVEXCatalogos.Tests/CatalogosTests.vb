@@ -367,6 +367,58 @@ Public Class CatalogoTests
     End Sub
 End Class
 
+Public Class AutorizadorYPreciosTests
+
+    <Fact>
+    Public Sub AutorizadorDeServicio_TrasEl1000SigueEl1001()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Autorizador_Servicio Where Emp_Id = @p0", vEmpresa)
+        Dim vAutorizador As New TAutorizadorServicio(Conexion())
+        vAutorizador.Col.Emp_Id = vEmpresa
+        Assert.Equal(1000L, vAutorizador.Consecutivo())
+        Escalar("Insert Into Autorizador_Servicio (Emp_Id, Autorizador_Id, Autorizador_Nombre) Values (@p0, 1000, 'Recargas')", vEmpresa)
+        Assert.Equal(1001L, vAutorizador.Consecutivo())
+    End Sub
+
+    <Fact>
+    Public Sub AutorizadorPorCadena_GuardaLaConfirmacionDeRecargas()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Autorizador_Servicio_x_Cadena Where Emp_Id = @p0", vEmpresa)
+        Dim vCadena As New TAutorizadorServicioXCadena(Conexion())
+        vCadena.Col.Initialize()
+        vCadena.Col.Emp_Id = vEmpresa
+        vCadena.Col.Autorizador_Id = 1001
+        vCadena.Col.Cadena_Id = 2
+        vCadena.Col.Autorizador_Terminal = "7"
+        vCadena.Col.Autorizador_Activa_Confirmacion_Recargas = True
+        Assert.True(vCadena.Insert(), vCadena.MSG_Error)
+        Dim vLeida As New TAutorizadorServicioXCadena(Conexion())
+        vLeida.Col.Emp_Id = vEmpresa
+        vLeida.Col.Autorizador_Id = 1001
+        vLeida.Col.Cadena_Id = 2
+        Assert.True(vLeida.ListKey(), vLeida.MSG_Error)
+        Assert.True(vLeida.Col.Autorizador_Activa_Confirmacion_Recargas)
+    End Sub
+
+    <Fact>
+    Public Sub BitacoraDePrecios_RestauraSoloLaDeSuEmpresa()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vOtra = Empresa_Nueva()
+        For Each vFila In {New Object() {vEmpresa, 150.0, 100.0}, New Object() {vOtra, 250.0, 200.0}}
+            Escalar("Delete From Articulo_x_Sucursal Where Emp_Id = @p0", vFila(0))
+            Escalar("Delete From AXS_Bitacora_Precio_Detalle Where Emp_Id = @p0", vFila(0))
+            Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1) Values (@p0, 1, 'CAFE', @p1)", vFila(0), vFila(1))
+            Escalar("Insert Into AXS_Bitacora_Precio_Detalle (Emp_Id, Bitacora_Id, Suc_Id, Articulo_Id, Articulo_Precio1_Ant) Values (@p0, 1, 1, 'CAFE', @p1)", vFila(0), vFila(2))
+        Next
+        Dim vBitacora As New TBitacoraPrecios(Conexion())
+        vBitacora.Col.Emp_Id = vEmpresa
+        vBitacora.Col.Bitacora_Id = 1
+        Assert.True(vBitacora.Restaurar_Bitacora(), vBitacora.MSG_Error)
+        Assert.Equal(100.0, CDbl(Escalar("Select AxS_Precio1 From Articulo_x_Sucursal Where Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(250.0, CDbl(Escalar("Select AxS_Precio1 From Articulo_x_Sucursal Where Emp_Id = @p0", vOtra)))
+    End Sub
+End Class
+
 ''' <summary>
 ''' TBitacoraSQL writes through the synchronizer's connection (HKLM\Software\CyvoDor\Sincronizador):
 ''' the fixture writes that key in a Mono registry folder of its own, pointing at the stand-in.
