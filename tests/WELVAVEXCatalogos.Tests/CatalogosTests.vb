@@ -401,6 +401,32 @@ Public Class AutorizadorYPreciosTests
     End Sub
 
     <Fact>
+    Public Sub Terminal_DeLaCaja_EsLaDeLaOperacionPedida()
+        Dim vEmpresa = Empresa_Nueva()
+        For Each vTabla In {"Autorizador_Tarjeta", "Autorizador_X_Tarjeta", "Autorizador_Tarjeta_Operacion", "Autorizador_X_Sucursal", "Autorizador_X_Caja"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = @p0", vEmpresa)
+        Next
+        ' Authorizer 1 keeps a terminal per operation (kind 1), authorizer 2 one per register (kind 0).
+        For Each vAutorizador In {1, 2}
+            Escalar("Insert Into Autorizador_Tarjeta (Emp_Id, Autorizador_Id, Autorizador_Codigo, Autorizador_Terminal_Operacion) Values (@p0, @p1, 'A', @p2)", vEmpresa, vAutorizador, 2 - vAutorizador)
+            Escalar("Insert Into Autorizador_X_Tarjeta (Emp_Id, Autorizador_Id, Tarjeta_Id) Values (@p0, @p1, 5)", vEmpresa, vAutorizador)
+            Escalar("Insert Into Autorizador_X_Sucursal (Emp_Id, Autorizador_Id, Suc_Id, AxS_Sucursal_Codigo) Values (@p0, @p1, 1, 'S1')", vEmpresa, vAutorizador)
+            For Each vOperacion In {"1", "2"}
+                Escalar("Insert Into Autorizador_Tarjeta_Operacion (Emp_Id, Autorizador_Id, Tarjeta_Operacion_Id) Values (@p0, @p1, @p2)", vEmpresa, vAutorizador, vOperacion)
+            Next
+        Next
+        For Each vOperacion In {"1", "2"}
+            Escalar("Insert Into Autorizador_X_Caja (Emp_Id, Autorizador_Id, Suc_Id, Caja_Id, AxC_Caja_Terminal, Tarjeta_Operacion_Id) Values (@p0, 1, 1, 3, @p1, @p2)", vEmpresa, "T" & vOperacion, vOperacion)
+        Next
+        Escalar("Insert Into Autorizador_X_Caja (Emp_Id, Autorizador_Id, Suc_Id, Caja_Id, AxC_Caja_Terminal, Tarjeta_Operacion_Id) Values (@p0, 2, 1, 3, 'T0', '0')", vEmpresa)
+        Dim vCaja As New TAutorizadorXCaja(Conexion())
+        For Each vCaso In {New Object() {1, "T2"}, New Object() {2, "T0"}}
+            Assert.True(vCaja.Datos_Terminal(vEmpresa, 1, 3, vCaso(0), 5, 2), vCaja.MSG_Error)
+            Assert.Equal({CStr(vCaso(1))}, (From vFila As DataRow In vCaja.Data.Tables(0).Rows Select CStr(vFila("Caja_Terminal"))).ToArray())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub BitacoraDePrecios_RestauraSoloLaDeSuEmpresa()
         Dim vEmpresa = Empresa_Nueva()
         Dim vOtra = Empresa_Nueva()
