@@ -401,6 +401,27 @@ Public Class AutorizadorYPreciosTests
     End Sub
 
     <Fact>
+    Public Sub BitacoraDeAutorizador_LeidaYCambiada_CambiaSuFila()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Autorizador_Servicio_Bitacora Where Emp_Id = @p0", vEmpresa)
+        Dim vBitacora As New TAutorizadorServicioBitacora(Conexion())
+        vBitacora.Col.Initialize()
+        vBitacora.Col.Emp_Id = vEmpresa
+        vBitacora.Col.Autorizador_Id = 1001
+        vBitacora.Col.Estado = "PE"
+        vBitacora.Col.Fecha_Respuesta_Autorizador = Now
+        Assert.True(vBitacora.Insert(), vBitacora.MSG_Error)
+        Dim vLeida As New TAutorizadorServicioBitacora(Conexion())
+        vLeida.Col.Emp_Id = vEmpresa
+        vLeida.Col.Autorizador_Id = 1001
+        Assert.True(vLeida.ListKey(), vLeida.MSG_Error)
+        vLeida.Col.Estado = "TE"
+        vLeida.Col.Fecha_Respuesta_Autorizador = Now
+        Assert.True(vLeida.Modify(), vLeida.MSG_Error)
+        Assert.Equal("TE", Escalar("Select Bitacora_Estado From Autorizador_Servicio_Bitacora Where Emp_Id = @p0", vEmpresa))
+    End Sub
+
+    <Fact>
     Public Sub Terminal_DeLaCaja_EsLaDeLaOperacionPedida()
         Dim vEmpresa = Empresa_Nueva()
         For Each vTabla In {"Autorizador_Tarjeta", "Autorizador_X_Tarjeta", "Autorizador_Tarjeta_Operacion", "Autorizador_X_Sucursal", "Autorizador_X_Caja"}
