@@ -424,6 +424,8 @@ Public Class TMonederoPlan
                         End Try
                     Next
                 End If
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception

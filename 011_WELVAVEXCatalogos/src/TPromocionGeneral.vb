@@ -361,8 +361,8 @@ Public Class TPromocionGeneral
     ''' <summary>
     ''' Marks Activo True for every branch listed by ObtenerNiveles that has a link row for
     ''' Param.Promocion. One query runs per branch. A failing branch query is logged and that
-    ''' branch stays unmarked. The method returns True whenever no exception escapes, so callers
-    ''' should read _Eof and the table.
+    ''' branch stays unmarked. The method returns True whenever the branch list loads and no
+    ''' exception escapes, so callers should read _Eof and the table.
     ''' </summary>
     Public Function ObtenerLocalizacion(Param As ParamFilter) As Boolean
         Dim lFila As DataRow
@@ -403,6 +403,8 @@ Public Class TPromocionGeneral
 
                     Next
                 End If
+            Else
+                Return False
             End If
 
             Return True

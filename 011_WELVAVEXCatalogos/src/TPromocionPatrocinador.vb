@@ -381,6 +381,8 @@ Public Class TPromocionPatrocinador
 
                 End If
 
+            Else
+                Return False
             End If
 
             Return True

@@ -386,6 +386,8 @@ Public Class TPromocionVolumen
                     Next
                 End If
 
+            Else
+                Return False
             End If
 
             Return True

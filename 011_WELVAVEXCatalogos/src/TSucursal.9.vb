@@ -208,6 +208,8 @@ Partial Public Class TSucursal
                         End Try
                     Next
                 End If
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception
