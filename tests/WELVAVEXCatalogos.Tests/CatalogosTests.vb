@@ -360,6 +360,23 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub Categoria_SinImagenesNiSubcategorias_SeLista()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Categoria_Articulo Where Emp_Id = @p0", vEmpresa)
+        Dim vCategoria As New TCategoriaArticulo(Conexion())
+        vCategoria.Col.Emp_Id = vEmpresa
+        vCategoria.Col.Nombre = "Lácteos"
+        Assert.True(vCategoria.Insert(), vCategoria.MSG_Error)
+        Dim vFiltro As New WELVAVEX.AccesoTablas.ParamFilter With {.Empresa = vEmpresa, .TipoFiltro = TParam.Id, .Id = vCategoria.Col.Categoria_Id}
+        Dim vLista = vCategoria.Lista(vFiltro)
+        Assert.NotNull(vLista)
+        Assert.Equal("", Assert.Single(vLista).Imagen_Path_Menu)
+        Dim vNiveles = vCategoria.ListaSubNiveles(vFiltro)
+        Assert.NotNull(vNiveles)
+        Assert.Equal(0, Assert.Single(vNiveles).SubCategoria_Id)
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
