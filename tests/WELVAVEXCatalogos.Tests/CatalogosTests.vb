@@ -377,6 +377,27 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub ClienteTarjeta_AlAsociar_CambiaLaTarjetaExistente_YAgregaLaNueva()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Cliente_Tarjeta Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Cliente_Tarjeta (Emp_Id, Cliente_Id, Tarjeta_Detalle_Id, Tarjeta_Id, Tarjeta_Nombre, Tarjeta_Numero) Values (@p0, 1, 1, 1, 'Visa', '4111')", vEmpresa)
+        Dim vDatos As New DataSet()
+        For Each vTabla In {"Asociar", "Excluir"}
+            vDatos.Tables.Add(vTabla)
+            For Each vColumna In {"Emp_Id", "Cliente_Id", "Tarjeta_Id", "Tarjeta_Nombre", "Tarjeta_Numero", "Tarjeta_Vence", "Tarjeta_Codigo"}
+                vDatos.Tables(vTabla).Columns.Add(vColumna)
+            Next
+        Next
+        vDatos.Tables(0).Rows.Add(vEmpresa, 1, 2, "Master", "5500", "12/30", "321")
+        vDatos.Tables(0).Rows.Add(vEmpresa, 1, 1, "Visa Oro", "4111", "11/29", "123")
+        Dim vTarjeta As New TClienteTarjeta(Conexion())
+        vTarjeta.Data = vDatos
+        Assert.True(vTarjeta.Asociar_Tarjetas(), vTarjeta.MSG_Error)
+        Assert.Equal("Visa Oro", Escalar("Select Tarjeta_Nombre From Cliente_Tarjeta Where Emp_Id = @p0 And Tarjeta_Detalle_Id = 1", vEmpresa))
+        Assert.Equal("Master", Escalar("Select Tarjeta_Nombre From Cliente_Tarjeta Where Emp_Id = @p0 And Tarjeta_Detalle_Id = 2", vEmpresa))
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
