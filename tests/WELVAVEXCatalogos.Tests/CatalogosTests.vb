@@ -398,6 +398,23 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub ComisionFormaPago_UnaFormaNueva_SeAgregaALasGuardadas()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Comision_Forma_Pago Where Emp_Id = @p0", vEmpresa)
+        For Each vFormas In {New Object() {1, 5.0}, New Object() {1, 6.0, 2, 3.0}}
+            Dim vLista As New List(Of TRegComisionFormaPago)
+            For i = 0 To vFormas.Length - 1 Step 2
+                vLista.Add(New TRegComisionFormaPago With {.FP_Id = vFormas(i), .Porcentaje = vFormas(i + 1)})
+            Next
+            Dim vComision As New TComisionFormaPago(Conexion())
+            vComision.Col.Emp_Id = vEmpresa
+            Assert.True(vComision.InsertaLista(vLista), vComision.MSG_Error)
+        Next
+        Assert.Equal(6.0, CDbl(Escalar("Select FP_Porcentaje From Comision_Forma_Pago Where Emp_Id = @p0 And FP_Id = 1", vEmpresa)))
+        Assert.Equal(3.0, CDbl(Escalar("Select FP_Porcentaje From Comision_Forma_Pago Where Emp_Id = @p0 And FP_Id = 2", vEmpresa)))
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
