@@ -418,10 +418,10 @@ Public Class TSubCategoriaArt
                           Select New ld.AccesoTablas.TRegSubCategoriaArt With _
                               {.SubCategoria_Id = CType(datos("Id"), Integer),
                               .Nombre = CType(datos("Nombre"), String),
-                               .Etiqueta_Titulo = CType(datos("EtiquetaTitulo"), String),
-                                .Meta_Descripcion = CType(datos("MetaDescripcion"), String),
-                               .Imagen_Path_Encabezado = CType(datos("ImagenEncabezado"), String),
-                                .Imagen_Path_Menu = CType(datos("ImagenMenu"), String)}).ToList
+                               .Etiqueta_Titulo = IIf(Not IsDBNull(datos("EtiquetaTitulo")), datos("EtiquetaTitulo"), ""),
+                                .Meta_Descripcion = IIf(Not IsDBNull(datos("MetaDescripcion")), datos("MetaDescripcion"), ""),
+                               .Imagen_Path_Encabezado = IIf(Not IsDBNull(datos("ImagenEncabezado")), datos("ImagenEncabezado"), ""),
+                                .Imagen_Path_Menu = IIf(Not IsDBNull(datos("ImagenMenu")), datos("ImagenMenu"), "")}).ToList
             Else
                 ' Raised so the query failure goes through the same logging and Nothing return as
                 ' a conversion error.
@@ -503,10 +503,10 @@ Public Class TSubCategoriaArt
                           Select New ld.AccesoTablas.TRegSubCategoriaArt With _
                               {.SubCategoria_Id = CType(datos("Id"), Integer),
                               .Nombre = CType(datos("Nombre"), String),
-                               .Etiqueta_Titulo = CType(datos("EtiquetaTitulo"), String),
-                                .Meta_Descripcion = CType(datos("MetaDescripcion"), String),
-                               .Imagen_Path_Encabezado = CType(datos("ImagenEncabezado"), String),
-                                .Imagen_Path_Menu = CType(datos("ImagenMenu"), String)}).ToList
+                               .Etiqueta_Titulo = IIf(Not IsDBNull(datos("EtiquetaTitulo")), datos("EtiquetaTitulo"), ""),
+                                .Meta_Descripcion = IIf(Not IsDBNull(datos("MetaDescripcion")), datos("MetaDescripcion"), ""),
+                               .Imagen_Path_Encabezado = IIf(Not IsDBNull(datos("ImagenEncabezado")), datos("ImagenEncabezado"), ""),
+                                .Imagen_Path_Menu = IIf(Not IsDBNull(datos("ImagenMenu")), datos("ImagenMenu"), "")}).ToList
             Else
                 Throw New Exception(_Sql.MSG_Error)
             End If
@@ -547,10 +547,10 @@ Public Class TSubCategoriaArt
                           Select New ld.AccesoTablas.TRegSubCategoriaArt With _
                               {.SubCategoria_Id = CType(datos("Id"), Integer),
                               .Nombre = CType(datos("Nombre"), String),
-                                .Etiqueta_Titulo = CType(datos("EtiquetaTitulo"), String),
-                                .Meta_Descripcion = CType(datos("MetaDescripcion"), String),
-                                .Imagen_Path_Encabezado = CType(datos("ImagenEncabezado"), String),
-                                .Imagen_Path_Menu = CType(datos("ImagenMenu"), String)}).ToList
+                                .Etiqueta_Titulo = IIf(Not IsDBNull(datos("EtiquetaTitulo")), datos("EtiquetaTitulo"), ""),
+                                .Meta_Descripcion = IIf(Not IsDBNull(datos("MetaDescripcion")), datos("MetaDescripcion"), ""),
+                                .Imagen_Path_Encabezado = IIf(Not IsDBNull(datos("ImagenEncabezado")), datos("ImagenEncabezado"), ""),
+                                .Imagen_Path_Menu = IIf(Not IsDBNull(datos("ImagenMenu")), datos("ImagenMenu"), "")}).ToList
             Else
                 Throw New Exception(_Sql.MSG_Error)
             End If
@@ -592,10 +592,10 @@ Public Class TSubCategoriaArt
                           Select New ld.AccesoTablas.TRegSubCategoriaArt With _
                               {.SubCategoria_Id = CType(datos("Id"), Integer),
                               .Nombre = CType(datos("Nombre"), String),
-                              .Etiqueta_Titulo = CType(datos("EtiquetaTitulo"), String),
-                               .Meta_Descripcion = CType(datos("MetaDescripcion"), String),
-                               .Imagen_Path_Encabezado = CType(datos("ImagenEncabezado"), String),
-                               .Imagen_Path_Menu = CType(datos("ImagenMenu"), String)}).ToList
+                              .Etiqueta_Titulo = IIf(Not IsDBNull(datos("EtiquetaTitulo")), datos("EtiquetaTitulo"), ""),
+                               .Meta_Descripcion = IIf(Not IsDBNull(datos("MetaDescripcion")), datos("MetaDescripcion"), ""),
+                               .Imagen_Path_Encabezado = IIf(Not IsDBNull(datos("ImagenEncabezado")), datos("ImagenEncabezado"), ""),
+                               .Imagen_Path_Menu = IIf(Not IsDBNull(datos("ImagenMenu")), datos("ImagenMenu"), "")}).ToList
             Else
                 Throw New Exception(_Sql.MSG_Error)
             End If
