@@ -463,8 +463,7 @@ Public Class TComisionRango : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
     ''' <summary>
     ''' The next id is the company's highest Rango_Id plus one, so existing ids 1, 2 and 5 give 6. A
-    ''' company with no ranges gets a NULL maximum and starts at 1, and a failed query also yields
-    ''' 1.
+    ''' company with no ranges gets a NULL maximum and starts at 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -484,7 +483,7 @@ Public Class TComisionRango : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 Consecutivo = 1
             End If
         Else
-            Consecutivo = 1
+            Throw New Exception(cSelect.MSG_Error)
         End If
 
         Return Consecutivo

@@ -345,8 +345,7 @@ Public Class TDepartamento
                 Return Resutado.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query does not open, this also returns 1.
-            Return 1
+            Throw New Exception(Resutado.MSG_Error)
         End If
     End Function
     ''' <summary>

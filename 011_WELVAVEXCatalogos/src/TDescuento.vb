@@ -2271,9 +2271,7 @@ Public Class TDescuento
             End If
 
         Else
-            ' A failed query also yields 1. Callers get an id either way and only learn of a
-            ' problem when the insert itself fails.
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
