@@ -415,6 +415,59 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub Comisiones_ListaLasUtilidades_YCambiaSoloElRangoDeSuMinimo()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Comision_Utilidad (Emp_Id, Rango_Id, Categoria_Id, Comision_Porcentaje) Values (@p0, 2, 5, 1.5)", vEmpresa)
+        Dim vUtilidades = New TComisionUtilidad(Conexion()).Lista(New ParamFilter With {.Empresa = vEmpresa})
+        Assert.NotNull(vUtilidades)
+        Assert.Equal(1.5, Assert.Single(vUtilidades).Porcentaje)
+
+        For Each vRango In {New Object() {0.0, 1000.0, 1.0}, New Object() {1000.0, 5000.0, 2.0}}
+            Escalar("Insert Into COMI_Comision_X_Sucursal (Emp_id, Suc_id, Comision_id, Comision_Rango_Minimo, Comision_Rango_Maximo, Porcentaje) Values (@p0, 1, 4, @p1, @p2, @p3)",
+                    vEmpresa, vRango(0), vRango(1), vRango(2))
+        Next
+        Dim vSucursal As New TComision_X_Sucursal(Conexion())
+        With vSucursal.Col
+            .Emp_Id = vEmpresa
+            .Suc_Id = 1
+            .Comision_Id = 4
+            .Minimo = 1000
+            .Maximo = 8000
+            .Porcentaje = 3
+        End With
+        Assert.True(vSucursal.Modify(), vSucursal.MSG_Error)
+        Assert.Equal(1.0, CDbl(Escalar("Select Porcentaje From COMI_Comision_X_Sucursal Where Emp_id = @p0 And Comision_Rango_Minimo = 0", vEmpresa)))
+        Assert.Equal(3.0, CDbl(Escalar("Select Porcentaje From COMI_Comision_X_Sucursal Where Emp_id = @p0 And Comision_Rango_Minimo = 1000", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub Departamento_Nuevo_SinImagenes_SaleEnLaLista()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vDepto As New TDepartamento(Conexion())
+        vDepto.Col.Emp_Id = vEmpresa
+        vDepto.Col.Nombre = "Abarrotes"
+        Assert.True(vDepto.Insert(), vDepto.MSG_Error)
+        Dim vLista = New TDepartamento(Conexion()).Lista(New ParamFilter With {.TipoFiltro = TParam.Empresa, .Empresa = vEmpresa})
+        Assert.NotNull(vLista)
+        Assert.Equal("Abarrotes", Assert.Single(vLista).Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub Descuento_DeTarjetas_SinPrecioPorDefecto_SeCargaYSeModifica()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Descuento_Venta (Emp_Id, Descuento_Id, Tipo_Id, Descuento_Nombre, Descuento_Monto, Descuento_Monto_Credito, Descuento_Fecha_Inicio, Descuento_Fecha_Final, " &
+                "Descuento_Hora_Inicio, Descuento_Hora_Final, Descuento_Dia1, Descuento_Dia2, Descuento_Dia3, Descuento_Dia4, Descuento_Dia5, Descuento_Dia6, Descuento_Dia7, Descuento_Global) " &
+                "Values (@p0, 1, 6, 'Tarjeta oro', 10, 0, @p1, @p1, @p1, @p1, 1, 1, 1, 1, 1, 1, 1, 0)", vEmpresa, #1/1/2026#)
+        Dim vDescuento As New TDescuento(Conexion())
+        vDescuento.Col.Emp_Id = vEmpresa
+        vDescuento.Col.Descuento_Id = 1
+        Assert.True(vDescuento.ListKey(), vDescuento.MSG_Error)
+        vDescuento.Col.Nombre = "Tarjeta platino"
+        Assert.True(vDescuento.Modify(), vDescuento.MSG_Error)
+        Assert.Equal("Tarjeta platino", Escalar("Select Descuento_Nombre From Descuento_Venta Where Emp_Id = @p0 And Descuento_Id = 1", vEmpresa))
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
