@@ -74,9 +74,16 @@ Public Class TDescuentoVentaArticuloExcluido
     Public Overrides Function Remove() As Boolean
         Try
             ' Consecutivo must be read into _Cols before the row is deleted, because the deletion
-            ' log below needs it and the row is gone afterwards. The return value of ListKey is
-            ' not checked.
-            Call ListKey()
+            ' log below needs it and the row is gone afterwards. When no row is found, the keys
+            ' ListKey cleared are put back for the delete.
+            Dim vEmp_Id = _Cols.Emp_Id
+            Dim vDescuento_Id = _Cols.Descuento_Id
+            Dim vArticulo_Id = _Cols.Articulo_Id
+            If Not ListKey() Then
+                _Cols.Emp_Id = vEmp_Id
+                _Cols.Descuento_Id = vDescuento_Id
+                _Cols.Articulo_Id = vArticulo_Id
+            End If
             Dim Delete As New TDelete(_Transaccion.Conexion)
             With Delete
                 .Table = "Descuento_Venta_Articulo_Excluido"
