@@ -468,6 +468,17 @@ Public Class CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub DataMatrix_ElLoteSeguidoDeOtroDato_SeLeeSinSuIdentificador()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Formato_DataMatrix_Encabezado (Id_Formato, Descripcion_Formato, Formato_Interno, Emp_Id) Values (1, 'Lote', 0, @p0)", vEmpresa)
+        Escalar("Insert Into Formato_DataMatrix_Detalle (Id_Formato, Identificador, Contenido, Cantidad_Caracteres, Orden, Rellenar_Ceros_Izquierda, Cantidad_Caracteres_Exacta, Identificador_Siguiente, Emp_Id) " &
+                "Values (1, '10', 'Lote', 20, 1, 0, 0, '', @p0)", vEmpresa)
+        Dim vDataMatrix As New TDataMatrix(Conexion())
+        Assert.True(vDataMatrix.Validar_DataMatrix(vEmpresa, "10LOTE7$21X", 1, False), vDataMatrix.Col.MsjError)
+        Assert.Equal("LOTE7", vDataMatrix.Col.Lote)
+    End Sub
+
+    <Fact>
     Public Sub SinLicencia_LaSucursalSeRechaza()
         Dim vLicencia As New TLicencia(Conexion())
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
