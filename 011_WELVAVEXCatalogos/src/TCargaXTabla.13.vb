@@ -343,7 +343,8 @@ Partial Public Class TCargaXTabla
             With lQueryPoliza
                 .Selected(New TField("top(1) Aseguradora_Poliza_Id"))
                 .From(New TFrom(pTablaTemp, True))
-                If .Open AndAlso .RowCount > 0 Then
+                If Not .Open Then Throw New Exception(.MSG_Error)
+                If .RowCount > 0 Then
                     Dim lUpdPoliza = New TUpdate(_Transaccion.Conexion)
                     ' This writes to the fixed affiliate table, not to pTablaBase, and marks
                     ' every affiliate of the policy inactive before the sheet is applied.

@@ -48,8 +48,8 @@ Partial Public Class TCargaXTabla
             Dim cns As New TQuery(_Transaccion.Conexion)
             ' Only the Periodo of the first staging row drives the delete, so the file is
             ' expected to hold a single period. Rows for other periods stay in the base table.
-            ' If the query fails to open or the staging table is empty, nothing is deleted and
-            ' the load goes on.
+            ' If the staging table is empty, nothing is deleted and the load goes on. A failed
+            ' read stops the load.
             With cns
                 .Selected(New TField("top(1) Periodo"))
                 .From(New TFrom(pTablaTemp, True))
@@ -62,6 +62,8 @@ Partial Public Class TCargaXTabla
                             Throw New Exception("Se produjo un error eliminando los articulos asociados a la aseguradora.")
                         End If
                     End If
+                Else
+                    Throw New Exception(.MSG_Error)
                 End If
 
             End With
@@ -158,6 +160,8 @@ Partial Public Class TCargaXTabla
                             Throw New Exception("Se produjo un error eliminando los articulos asociados a la aseguradora.")
                         End If
                     End If
+                Else
+                    Throw New Exception(.MSG_Error)
                 End If
 
             End With
@@ -339,6 +343,8 @@ Partial Public Class TCargaXTabla
                             Throw New Exception("Se produjo un error eliminando los articulos asociados al proveedor.")
                         End If
                     End If
+                Else
+                    Throw New Exception(.MSG_Error)
                 End If
 
             End With

@@ -273,6 +273,8 @@ Partial Public Class TCargaXTabla
                             Throw New System.Exception("Se produjo un error eliminando los articulos asociados al convenio. " & Mensaje1)
                         End If
                     End If
+                Else
+                    Throw New System.Exception(.MSG_Error)
                 End If
             End With
         End If
@@ -370,6 +372,8 @@ Partial Public Class TCargaXTabla
                             Throw New System.Exception("Se produjo un error eliminando los articulos asociados al convenio. " & Mensaje1)
                         End If
                     End If
+                Else
+                    Throw New System.Exception(.MSG_Error)
                 End If
             End With
         End If
@@ -472,8 +476,7 @@ Partial Public Class TCargaXTabla
                         Throw New System.Exception("No se obtuvo el identificador de la aseguradora para inactivar las pólizas.")
                     End If
                 Else
-                    ' A failed read also stops the policy load. In the agreement loads a failed read
-                    ' skips the clearing step without raising an error.
+                    ' A failed read also stops the policy load, as it does the other loads.
                     Throw New System.Exception(.MSG_Error)
                 End If
             End With
