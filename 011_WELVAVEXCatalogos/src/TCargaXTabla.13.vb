@@ -34,7 +34,7 @@ Partial Public Class TCargaXTabla
                                               New TConcat(New TField("Linea"), New TValue(". Columna: " &
                                                                                             pColumna & ". El valor debe numérico no mayor a 9,223,372,036,854,775,807.|"), " "), " "))
             .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
-            .Where(New TField(pColumna), OperadoresFiltros.iMayorQue, New TValue(9223372036854775807L))
+            .Where(New TField("CONVERT(float, " & pColumna & ")"), OperadoresFiltros.iMayorQue, New TValue(9223372036854775807L))
 
             If Not .Execute Then
                 Throw New Exception(.MSG_Error)
