@@ -937,8 +937,8 @@ Public Class TCadena
                 Return Obj.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        ' A failed query also yields 1.
-        Return 1
+        ' A failed query throws, so Insert logs it and returns False.
+        Throw New Exception(Obj.MSG_Error)
     End Function
     ''' <summary>
     ''' Deletes the Parametro_Cadena rows of the chain in _Cols and queues a log entry. It does not

@@ -1041,7 +1041,7 @@ Public Class TCaja
 
     ''' <summary>
     ''' Next Caja_Id within one company and branch: the highest existing id plus one. Existing
-    ''' ids 1, 2 and 5 give 6. A branch with no registers, or a failed query, gives 1.
+    ''' ids 1, 2 and 5 give 6. A branch with no registers gives 1; a failed query throws.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim xQuery As New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -1061,13 +1061,13 @@ Public Class TCaja
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(xQuery.MSG_Error)
         End If
     End Function
 
     ''' <summary>
     ''' Next audit id for the number-change log, counted per register. Existing 1 to 7 gives 8,
-    ''' and an empty log or failed query gives 1.
+    ''' and an empty log gives 1; a failed query throws.
     ''' </summary>
     Protected Function GetNext_Bitacora() As Long
         Dim xQuery As New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -1088,7 +1088,7 @@ Public Class TCaja
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(xQuery.MSG_Error)
         End If
     End Function
 

@@ -291,8 +291,8 @@ Public Class TCampoCustomPredefinido : Inherits TManagerTable
                 Return sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A query that fails to open also yields 1.
-            Return 1
+            ' A query that fails to open throws, so Insert logs it and returns False.
+            Throw New Exception(sql.MSG_Error)
         End If
     End Function
 End Class
