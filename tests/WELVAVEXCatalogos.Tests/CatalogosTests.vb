@@ -484,6 +484,24 @@ Public Class CatalogoTests
         Assert.False(vLicencia.Verificar_Licencia(Empresa_Nueva(), 11001))
         Assert.Equal("No existe la licencia asociada a la sucursal", vLicencia.MSG_Error)
     End Sub
+
+    <Fact>
+    Public Sub Cadena_SinGerenteSeLista_YSusTiposDeAsientoSeGuardanComoSeListan()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Cadena Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Cadena_Tipo_Asientos Where Emp_id = @p0", vEmpresa)
+        Escalar("Insert Into Cadena (Emp_Id, Cadena_Id, Cadena_Nombre) Values (@p0, 1, 'Norte')", vEmpresa)
+        Escalar("Insert Into Cadena_Tipo_Asientos (Emp_id, Cadena_id, Tipo_Asiento_Def, Tipo_Asiento_id, Tipo_Asiento_Descripcion) Values (@p0, 1, 'VENTAS', 3, 'Ventas')", vEmpresa)
+        Dim vCadena As New TCadena(Conexion())
+        Dim vFiltro As New WELVAVEX.AccesoTablas.ParamFilter With {.Empresa = vEmpresa, .Id = 1}
+        Dim vLista = vCadena.Lista(vFiltro)
+        Assert.NotNull(vLista)
+        Assert.Equal("", vLista(0).Gerente)
+        Assert.True(vCadena.ListTipoAsientos(vFiltro), vCadena.MSG_Error)
+        vCadena.Data.Tables(0).Rows(0)("Tipo_Asiento_id") = 7
+        Assert.True(vCadena.InsertTipoAsientos(), vCadena.MSG_Error)
+        Assert.Equal(7, CInt(Escalar("Select Tipo_Asiento_id From Cadena_Tipo_Asientos Where Emp_id = @p0 And Tipo_Asiento_Def = 'VENTAS'", vEmpresa)))
+    End Sub
 End Class
 
 Public Class AutorizadorYPreciosTests
