@@ -502,6 +502,23 @@ Public Class CatalogoTests
         Assert.True(vCadena.InsertTipoAsientos(), vCadena.MSG_Error)
         Assert.Equal(7, CInt(Escalar("Select Tipo_Asiento_id From Cadena_Tipo_Asientos Where Emp_id = @p0 And Tipo_Asiento_Def = 'VENTAS'", vEmpresa)))
     End Sub
+
+    <Fact>
+    Public Sub CampoCustom_AlBorrarlo_QuedaElDeOtraEmpresa()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vOtra = Empresa_Nueva()
+        For Each vEmp In {vEmpresa, vOtra}
+            Escalar("Delete From Campo_Custom Where Emp_Id = @p0", vEmp)
+            Escalar("Insert Into Campo_Custom (Emp_Id, Tabla_Id, Campo_Id, Campo_Nombre, Campo_Tipo) Values (@p0, 1, 2, 'Color', 1)", vEmp)
+        Next
+        Dim vCampo As New TCampoCustom(Conexion())
+        vCampo.Col.Emp_Id = vEmpresa
+        vCampo.Col.Tabla_Id = 1
+        vCampo.Col.Campo_Id = 2
+        Assert.True(vCampo.Remove(), vCampo.MSG_Error)
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Campo_Custom Where Emp_Id = @p0", vEmpresa)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Campo_Custom Where Emp_Id = @p0", vOtra)))
+    End Sub
 End Class
 
 Public Class AutorizadorYPreciosTests
