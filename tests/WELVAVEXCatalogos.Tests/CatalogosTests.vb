@@ -519,6 +519,26 @@ Public Class CatalogoTests
         Assert.Equal(0, CInt(Escalar("Select Count(*) From Campo_Custom Where Emp_Id = @p0", vEmpresa)))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From Campo_Custom Where Emp_Id = @p0", vOtra)))
     End Sub
+
+    <Fact>
+    Public Sub Caracteristicas_UnDetalleSinImagen_SeListaEnSuGrupo()
+        Dim vGrupo As New TCaracteristicaGrupo(Conexion())
+        vGrupo.Col.Emp_Id = Empresa_Nueva()
+        vGrupo.Col.Nombre = "Talla"
+        Assert.True(vGrupo.Insert(), vGrupo.MSG_Error)
+        Dim vSubGrupo As New TCaracteristicaSubGrupo(Conexion())
+        vSubGrupo.Col.CaracterGrupo_Id = vGrupo.Col.Id
+        vSubGrupo.Col.Nombre = "Camisa"
+        Assert.True(vSubGrupo.Insert(), vSubGrupo.MSG_Error)
+        Dim vDetalle As New TCaracteristicaSubGrupoDetalle(Conexion())
+        vDetalle.Col.CaracterSubGrupo_Id = vSubGrupo.Col.Id
+        vDetalle.Col.Nombre = "M"
+        Assert.True(vDetalle.Insert(), vDetalle.MSG_Error)
+        Dim vLista = vDetalle.Lista_Grupo(vGrupo.Col.Id)
+        Assert.NotNull(vLista)
+        Assert.Equal("M", Assert.Single(vLista).Nombre)
+        Assert.Equal("", vLista(0).Imagen)
+    End Sub
 End Class
 
 Public Class AutorizadorYPreciosTests
