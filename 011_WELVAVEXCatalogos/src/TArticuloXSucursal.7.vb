@@ -130,6 +130,13 @@ Partial Public Class TArticuloXSucursal
                             _Cols.Precio4 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen4) / 100, 2), pRedondeos)
                             _Cols.Precio5 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen5) / 100, 2), pRedondeos)
                             _Cols.Precio6 = Rutinas.Redondear(Math.Round(xCosto_Precio_Real + (xCosto_Precio_Real * _Cols.Margen6) / 100, 2), pRedondeos)
+                        Else
+                            _Cols.Precio1 = fReg("Precio1")
+                            _Cols.Precio2 = fReg("Precio2")
+                            _Cols.Precio3 = fReg("Precio3")
+                            _Cols.Precio4 = fReg("Precio4")
+                            _Cols.Precio5 = fReg("Precio5")
+                            _Cols.Precio6 = fReg("Precio6")
                         End If
                     Case 2 ' LIFO
                         If _Cols.Costo_Actual > 0 Then
@@ -140,6 +147,13 @@ Partial Public Class TArticuloXSucursal
                             _Cols.Precio4 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen4) / 100, 2), pRedondeos)
                             _Cols.Precio5 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen5) / 100, 2), pRedondeos)
                             _Cols.Precio6 = Rutinas.Redondear(Math.Round(_Cols.Costo_Actual + (_Cols.Costo_Actual * _Cols.Margen6) / 100, 2), pRedondeos)
+                        Else
+                            _Cols.Precio1 = fReg("Precio1")
+                            _Cols.Precio2 = fReg("Precio2")
+                            _Cols.Precio3 = fReg("Precio3")
+                            _Cols.Precio4 = fReg("Precio4")
+                            _Cols.Precio5 = fReg("Precio5")
+                            _Cols.Precio6 = fReg("Precio6")
                         End If
                 End Select
 
