@@ -23,7 +23,7 @@ Partial Public Class TArticuloXSucursal
         Try
             ' The same join is reused by both updates, so prices and margins are written for
             ' the same set of rows.
-            Dim oJoin As New TJoin(TTipoJoin.Left, pTablaTemporal, "TMP", True)
+            Dim oJoin As New TJoin(TTipoJoin.Inner, pTablaTemporal, "TMP", True)
             With oJoin
                 .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMP", "Emp_Id"))
                 .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("TMP", "Suc_Id"))
