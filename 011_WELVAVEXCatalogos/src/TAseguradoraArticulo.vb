@@ -31,9 +31,9 @@ Public Class TAseguradoraArticulo
             VInsert.Into("ArticuloAseg_Fec_Actualizacion", New TValue(Now))
             If VInsert.Execute Then
                 Dim Qconsult As TQuery = New TQuery(_Transaccion.Conexion)
-                ' Reads the identity back so Col.Id refers to the new row. If this read fails,
-                ' Insert still returns True and Col.Id keeps its previous value.
-                Qconsult.Selected(New TField("IDENT_CURRENT('Aseguradora_Articulo')"))
+                ' Reads this session's identity back so Col.Id refers to the new row. If this read
+                ' fails, Insert still returns True and Col.Id keeps its previous value.
+                Qconsult.Selected(New TField("@@IDENTITY"))
                 If (Qconsult.Open) Then
                     _Cols.Id = Qconsult.Data.Rows(0).Item(0)
                 End If
