@@ -673,3 +673,23 @@ Public Class BitacoraSQLTests
         Assert.Equal(2, CInt(Escalar("Select Count(*) From Bitacora_SQL Where Bitacora_Referencia = @p0", vReferencia)))
     End Sub
 End Class
+
+Public Class ArticuloXSucursalTests
+
+    <Fact>
+    Public Sub Localizacion_PoneCadaSucursalEnSuNivel3()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Empresa (Emp_Id, Emp_Nombre) Values (@p0, 'Empresa')", vEmpresa)
+        Escalar("Insert Into Nivel1 (Emp_Id, Nivel1_Id, Nivel1_Nombre) Values (@p0, 1, 'Pais')", vEmpresa)
+        Escalar("Insert Into Nivel2 (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel2_Nombre) Values (@p0, 1, 1, 'Region')", vEmpresa)
+        Escalar("Insert Into Nivel3 (Emp_Id, Nivel1_Id, Nivel2_Id, Nivel3_Id, Nivel3_Nombre) Values (@p0, 1, 1, 1, 'Norte'), (@p0, 1, 1, 2, 'Sur')", vEmpresa)
+        Escalar("Insert Into Sucursal (Emp_Id, Suc_Id, Suc_Nombre, Suc_CEDI, Nivel1_Id, Nivel2_Id, Nivel3_Id) Values (@p0, 1, 'Norte', 0, 1, 1, 1), (@p0, 2, 'Sur', 0, 1, 1, 2)", vEmpresa)
+
+        Dim vAxS As New TArticuloXSucursal(Conexion())
+        Assert.True(vAxS.ObtenerLocalizacion(New ParamFilter With {.Empresa = vEmpresa, .EsCedi = True, .Articulo = "X"}), vAxS.MSG_Error)
+        Assert.Equal(2, vAxS.Data.Tables(0).Rows.Count)
+        For Each vFila As DataRow In vAxS.Data.Tables(0).Rows
+            Assert.Equal(CInt(vFila("Nivel3_Id")), CInt(vFila("Suc_Id")))
+        Next
+    End Sub
+End Class
