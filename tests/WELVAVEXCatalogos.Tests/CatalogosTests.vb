@@ -693,3 +693,18 @@ Public Class ArticuloXSucursalTests
         Next
     End Sub
 End Class
+
+Public Class AseguradoraTests
+
+    <Fact>
+    Public Sub ArticuloDeAseguradora_GuardaElDescuentoCambiado()
+        Dim vEnlace As New TAseguradoraArticulo(Conexion())
+        vEnlace.Col.Aseguradora_Id = Empresa_Nueva()
+        vEnlace.Col.Articulo_Id = "A1"
+        vEnlace.Col.Articulo_Descuento = 5
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        vEnlace.Col.Articulo_Descuento = 12
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.Equal(12.0, CDbl(Escalar("Select Aseguradora_Articulo_Descuento From Aseguradora_Articulo Where Aseguradora_Articulo_Id = @p0", vEnlace.Col.Id)))
+    End Sub
+End Class
