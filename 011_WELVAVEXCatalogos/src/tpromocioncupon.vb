@@ -476,9 +476,9 @@ Public Class TPromocionCupon
                     Next
                     'end del for
                 End If
+            Else
+                Return False
             End If
-            ' True is returned unless an exception escapes here. A failure inside Obtener_Niveles
-            ' shows only through _MsgError.
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
