@@ -1411,7 +1411,7 @@ CREATE TABLE cx_Tabla_columna (
     columna_nombre_tabla varchar(255) NULL,
     columna_tipo varchar(255) NULL,
     columna_largo varchar(255) NULL,
-    columna_valorxdefecto datetime NULL,
+    columna_valorxdefecto varchar(255) NULL,
     bd_id int NULL,
     tabla_id int NULL,
     columna_cargar varchar(255) NULL,
@@ -3010,7 +3010,7 @@ CREATE TABLE Descuento_Venta (
     Descuento_Aplica_Volumen bit NULL,
     Descuento_Global bit NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Descuento_Dia float NULL,
     Articulo_Activo_Venta bit NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id)
@@ -3021,7 +3021,7 @@ CREATE TABLE Descuento_Venta_Sucursal (
     Descuento_Id int NOT NULL,
     Suc_Id int NOT NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Articulo_Activo_Venta bit NULL,
     Articulo_Id varchar(50) NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Suc_Id)
@@ -3033,7 +3033,7 @@ CREATE TABLE Descuento_Venta_Articulo (
     Articulo_Id varchar(50) NOT NULL,
     Descuento_Porcentaje float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Categoria_Id int NULL,
     Porcentaje_Contado float NULL,
     SubCategoria_Id int NULL,
@@ -3056,7 +3056,7 @@ CREATE TABLE Descuento_Venta_Categoria (
     Porcentaje_Contado float NULL,
     Porcentaje_Credito float NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Prov_Id int NULL
 )
 GO
@@ -3065,7 +3065,7 @@ CREATE TABLE Descuento_Venta_Departamento (
     Descuento_Id int NOT NULL,
     Depto_Id int NOT NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     PRIMARY KEY (Emp_Id, Descuento_Id, Depto_Id)
 )
 GO
@@ -3075,7 +3075,7 @@ CREATE TABLE Descuento_Venta_Proveedor (
     Prov_Id int NOT NULL,
     Categoria_Id int NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Articulo_Activo_Venta bit NULL
 )
 GO

@@ -57,7 +57,7 @@ CREATE TABLE Descuento_Venta_Articulo_Excluido (
     Descuento_Id int NULL,
     Articulo_Id varchar(255) NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:767
@@ -65,7 +65,8 @@ CREATE TABLE Descuento_Venta_Cliente (
     Emp_Id int NULL,
     Descuento_id int NULL,
     Cliente_Id int NULL,
-    Descuento_Fec_Actualizacion datetime NULL
+    Descuento_Fec_Actualizacion datetime NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:775
@@ -75,7 +76,7 @@ CREATE TABLE Descuento_Venta_Tipo_Cliente (
     Tipo_Cliente_Id int NULL,
     Descuento_Activo bit NULL,
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- 013_WELVAVEXChatBot/src/TSolicitudArticulo.vb:394

@@ -868,7 +868,7 @@ GO
 -- TFacturaLinea.12.vb:167
 CREATE TABLE Descuento_Venta_Marca_Comercial (
     Descuento_Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Marca_Comercial_Id int NULL,
     Emp_Id smallint NULL,
     Descuento_Id int NULL
@@ -889,7 +889,8 @@ CREATE TABLE Descuento_Venta_Tarjetas (
     Categoria_Id int NULL,
     Depto_Id int NULL,
     Descuento_Porcentaje float NULL,
-    Prov_Id int NULL
+    Prov_Id int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 
