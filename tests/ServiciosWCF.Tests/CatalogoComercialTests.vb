@@ -52,6 +52,15 @@ Public Class CatalogoComercialTests
     End Sub
 
     <Fact>
+    Public Sub Descuento_DeTarjetas_SeGuardaYSeBorra()
+        Dim llave = Token()
+        Dim descuentoId = Id(New WCFCatalogoAux().Descuento_Insert(llave, New TRegDescuento With {.Emp_Id = Emp, .Tipo_Id = 6, .Nombre = "Tarjeta 6161",
+            .Fecha_Inicio = Today, .Fecha_Final = Today.AddDays(1), .Hora_Inicio = #1/1/1900#, .Hora_Final = #1/1/1900 11:59:59 PM#}))
+        Assert.Equal("", New WCFCatalogoAux().Descuento_Delete(llave, Emp, descuentoId))
+        Assert.Null(New WCFCatalogoAux().Descuento_ListKey(llave, Emp, descuentoId))
+    End Sub
+
+    <Fact>
     Public Sub PromocionVolumen_SusSucursalesSeLeenYSeBorra()
         Dim llave = Token()
         Dim promocionId = Id(New WCFCatalogoAux().Promocion_Volumen_Insert(llave, New TRegPromocionVolumen With {.Emp_Id = Emp, .Nombre = "Volumen 6161"}))
