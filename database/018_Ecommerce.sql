@@ -198,7 +198,7 @@ GO
 
 -- TEcoArticulo.10.vb:208
 CREATE TABLE Eco_Atributo (
-    Atributo_Id int NULL,
+    Atributo_Id int IDENTITY(1,1) NOT NULL,
     Nombre varchar(255) NULL,
     Emp_Id int NULL,
     Tipo_Orden varchar(255) NULL,
@@ -209,7 +209,7 @@ GO
 
 -- TEcoArticulo.10.vb:196
 CREATE TABLE Eco_Atributo_Detalle (
-    Atributo_Detalle_Id int NULL,
+    Atributo_Detalle_Id int IDENTITY(1,1) NOT NULL,
     Atributo_Id int NULL,
     Nombre varchar(255) NULL,
     Fec_Actualizacion datetime NULL
