@@ -139,6 +139,7 @@ Public Class TDescuentoVentaCategoria : Inherits WELVAVEX.AccesoTablas.TManagerT
         .Selected(New WELVAVEX.AccesoDatos.TField("A", "SubCategoria4_Id"))
         .Selected(New WELVAVEX.AccesoDatos.TField("A", "Porcentaje_Contado"))
         .Selected(New WELVAVEX.AccesoDatos.TField("A", "Porcentaje_Credito"))
+        .Selected(New WELVAVEX.AccesoDatos.TField("A", "Consecutivo"))
 
         .From(New WELVAVEX.AccesoDatos.TFrom("Descuento_Venta_Categoria", "A", True))
 
@@ -291,6 +292,7 @@ Public Class TDescuentoVentaCategoria : Inherits WELVAVEX.AccesoTablas.TManagerT
       _Cols.SubCategoria4_Id = CInt(.Item("SubCategoria4_Id"))
       _Cols.Porcentaje = CDbl(.Item("Porcentaje_Contado"))
       _Cols.Porcentaje_Credito = CDbl(.Item("Porcentaje_Credito"))
+      _Cols.Consecutivo = CInt(.Item("Consecutivo"))
     End With
   End Sub
 
