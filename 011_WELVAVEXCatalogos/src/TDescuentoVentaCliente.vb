@@ -36,6 +36,11 @@ Public Class TDescuentoVentaCliente
                 ' The id is set on _Cols before Execute runs, so a failed insert still leaves
                 ' the new id in _Cols.
                 .Descuento_Id = CInt(GetNext_Identity())
+                MyUpd.Table = "Descuento_Venta_Cliente"
+                MyUpd.Into("Emp_Id", New TValue(.Emp_Id))
+                MyUpd.Into("Descuento_Id", New TValue(.Descuento_Id))
+                MyUpd.Into("Cliente_Id", New TValue(.Cliente_Id))
+                MyUpd.Into("Descuento_Fec_Actualizacion", New TValue(Now))
                 If MyUpd.Execute Then
                     Return True
                 Else
