@@ -231,6 +231,8 @@ Public Class TDescuentoVentaDepartamento
                                 Select New TRegDescuentoVentaDepto With {.Emp_Id = A!Emp_ID, .Descuento_Id = A!Descuento_ID, .Depto_Id = A!Depto_Id}).ToList()
                     End If
                 Else
+                    Save_Msg(Me, .MSG_Error, "Lista")
+                    _MsgError = .MSG_Error
                     ListaDatos = Nothing
                 End If
                 Return ListaDatos
