@@ -147,7 +147,7 @@ Public Class TDescuentoVentaProveedor
             With _Q
                 .Selected(New TField("A", "Emp_Id"))
                 .Selected(New TField("A", "Descuento_Id"))
-                .Selected(New TField("A", "Categoria_Id"))
+                .Selected(New TField("A", "Prov_Id"))
                 .From(New TFrom("Descuento_Venta_Proveedor", "A"))
                 .Where(New TField("A", "Emp_ID"), Opcode.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("A", "Descuento_ID"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
