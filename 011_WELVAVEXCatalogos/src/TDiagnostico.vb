@@ -278,6 +278,8 @@ Public Class TDiagnostico
 
                 End If
             Else
+                Save_Msg(Me, Sql.MSG_Error, "Lista")
+                Me._MsgError = Sql.MSG_Error
                 L = Nothing
             End If
 
