@@ -49,11 +49,12 @@ Public Class TDum14
                                 Sql.Into("Dum_Cantidad", New TValue(dr.Item("Factor").ToString))
                                 Sql.Into("Dum_Fec_Actualizacion", New TValue(Now))
 
-                                ' A rejected row is logged and the loop goes on with the next one.
-                                ' The method returns False only when an exception is thrown, so a
-                                ' partial write can still report True.
+                                ' A rejected row is logged and ends the write, and the method
+                                ' returns False with MsgError set.
                                 If Not Sql.Execute Then
                                         MENSAJES.Metodos.Save_Msg(Me, Sql.MSG_Error, "Insert")
+                                        _MsgError = Sql.MSG_Error
+                                        Return False
                                 End If
 
                         Next
@@ -70,7 +71,7 @@ Public Class TDum14
 
         ''' <summary>
         ''' Writes the single row held in Col without touching the product's other codes. Like
-        ''' Insert, it reports False only on an exception, and a rejected statement is only logged.
+        ''' Insert, it reports False when the statement is rejected or an exception is thrown.
         ''' </summary>
         Public Function Insert_Unitario() As Boolean
                 Try
@@ -89,6 +90,8 @@ Public Class TDum14
 
                         If Not Sql.Execute Then
                                 MENSAJES.Metodos.Save_Msg(Me, Sql.MSG_Error, "Insert")
+                                _MsgError = Sql.MSG_Error
+                                Return False
                         End If
 
                         Return True
