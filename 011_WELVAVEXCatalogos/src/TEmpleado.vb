@@ -231,7 +231,8 @@ Public Class TEmpleado
                         Select New TRegEmpleado() With {
                             .Empleado_Id = DataRowItem("Id"),
                             .Nombre = DataRowItem("Nombre"),
-                            .Empleado_Identificador = DataRowItem("Identificador")
+                            .Empleado_Identificador = DataRowItem("Identificador"),
+                            .Registro_Huella_Obligatorio = DataRowItem("Huella_Obligatorio")
                                    }).ToList
 
 
@@ -277,9 +278,11 @@ Public Class TEmpleado
                 End If
             Else
                 MENSAJES.Metodos.Save_Msg(Me, Tbl.MSG_Error, "Lista_x_Nombre")
+                _MsgError = Tbl.MSG_Error
                 Return False
             End If
         Catch ex As Exception
+            MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
         End Try
