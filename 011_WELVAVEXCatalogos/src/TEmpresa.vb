@@ -118,6 +118,7 @@ Public Class TEmpresa : Inherits WELVAVEX.AccesoTablas.TManagerTable
             _Transaccion.BeginTransaction()
             ' Each Borrar step appends an entry to _Bitacora only after its delete succeeds, so
             ' the log lists exactly the deletes that ran. Concepto is the class name.
+            _Bitacora = New WELVAVEX.BITACORASQL.TBitacoraSQL
             _Bitacora.Concepto = Me.GetType().Name
             ' Dependent rows are deleted first and the Empresa row goes last. All six deletes
             ' share one transaction. The first one that fails throws, and the rollback below
@@ -516,7 +517,8 @@ Public Class TEmpresa : Inherits WELVAVEX.AccesoTablas.TManagerTable
                             ' each row before the next Into calls.
                             _Insert.Clear()
                         Else
-                            MENSAJES.Save_Msg(Me, _Query.MSG_Error, "AsociarEmpresaUsuarioRol")
+                            MENSAJES.Save_Msg(Me, _Insert.MSG_Error, "AsociarEmpresaUsuarioRol")
+                            _MsgError = _Insert.MSG_Error
                             Return False
                         End If
                     Next
@@ -554,7 +556,13 @@ Public Class TEmpresa : Inherits WELVAVEX.AccesoTablas.TManagerTable
                             Dim _SegEmpresaXRol As New WELVAVEX.Seguridad.TSegEmpresaXRol(_Transaccion.Conexion)
                             _SegEmpresaXRol.Col.Emp_Id = pEmp_Id
                             _SegEmpresaXRol.Col.Rol_Id = _Query.Data.Rows(0)("Rol_Padre")
-                            If _SegEmpresaXRol.Insert() Then AsociarEmpresaANivelesSuperiores(_Query.Data.Rows(0)("Rol_Padre"), pEmp_Id)
+                            If Not _SegEmpresaXRol.Insert() Then
+                                _MsgError = _SegEmpresaXRol.MSG_Error
+                                Return False
+                            End If
+                            Return AsociarEmpresaANivelesSuperiores(_Query.Data.Rows(0)("Rol_Padre"), pEmp_Id)
+                        Else
+                            Return False
                         End If
                     Else
                         Return True
