@@ -70,7 +70,7 @@ Public Class TEmpresaDash
                 ' With no rows the list stays the empty one created above, not Nothing, so an
                 ' empty table and a failed query can be told apart.
                 If (Query.RowCount > 0) Then
-                    lst = (From n In DirectCast(Query.Data.Rows, IEnumerable(Of Object))
+                    lst = (From n In Query.Data.Rows.Cast(Of Object)()
                           Let Item = New TRegEmpresaDash() With {
                           .Emp_Id = n.Item("Id"), .Calendario_Id = n.Item("Calendario_Id"),
                           .Nombre = n.Item("Nombre"), .Cedula = n.Item("Cedula"),
