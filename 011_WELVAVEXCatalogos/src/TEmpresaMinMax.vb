@@ -226,15 +226,25 @@ Public Class TEmpresaMinMax
         End Try
     End Function
 
+    Private Function RemoveEmpresa() As Boolean
+        Dim MyDel As New TDelete(_Transaccion.Conexion)
+        MyDel.Table = "Empresa_Min_Max"
+        MyDel.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
+        If MyDel.Execute() Then Return True
+        Save_Msg(Me, MyDel.MSG_Error, "SalvarRangos")
+        _MsgError = MyDel.MSG_Error
+        Return False
+    End Function
+
     ''' <summary>
-    ''' Deletes the rows matching the four key fields now in Col, then inserts every row of the
+    ''' Deletes every row of the company now in Col.Emp_Id, then inserts every row of the
     ''' first loaded table. That table must come from List, because the accented aliases it reads
-    ''' are only produced there. If Remove fails, control reaches End Function and the default False
+    ''' are only produced there. If that delete fails, control reaches End Function and the default False
     ''' is returned.
     ''' </summary>
     Public Function SalvarRangos() As Boolean
         Try
-            If Remove() Then
+            If RemoveEmpresa() Then
                 For Each D As DataRow In _Data.Tables(0).Rows
                     _Cols.PV_Min = D("PV_Mín")
                     _Cols.PV_Max = D("PV_Máx")
