@@ -66,8 +66,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     End Function
 
     ''' <summary>
-    ''' Returns True once the definition row is written. A failure while creating the menu only
-    ''' reaches Save_Msg and _MsgError. An exception from VerificarMenu ends in the Catch with the
+    ''' Returns True once the definition row is written. A failure while creating the menu ends in
+    ''' the Catch and returns False. An exception from VerificarMenu ends in the Catch with the
     ''' row already inserted.
     ''' </summary>
     Public Function InsertMultiple(ByVal pRol_id As Integer, ByVal pUsuario_id As Integer) As Boolean
@@ -221,8 +221,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     ''' <summary>
     ''' Clears the specification's values in Articulo_Espec_Custom before deleting the definition
     ''' row, and that result is not checked. The menu is deleted only after the definition row,
-    ''' using the 1 to 30 mapping. A failure while deleting the menu does not change the True
-    ''' result.
+    ''' using the 1 to 30 mapping. A failure while deleting the menu returns False.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Dim Tran As WELVAVEX.AccesoDatos.TDelete
@@ -238,7 +237,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 If .Execute() Then
                     IdMenu = ObtenerMenuId_EspecificacionCustom(_Cols.Espec_Id)
-                    BorrarMenu(IdMenu)
+                    If Not BorrarMenu(IdMenu) Then Throw New Exception(_MsgError)
 
                     Return True
                 Else
@@ -541,8 +540,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     ''' <summary>
     ''' Creates the menu entry and its single Detalle option (Opcion_Id 1), then grants both to
     ''' pRolId and pUsuarioId, all under module 200. Each insert runs only if the previous one
-    ''' succeeded. A failure throws into the Catch, which logs and sets _MsgError without telling
-    ''' the caller. Rows already inserted remain unless a surrounding transaction is rolled back.
+    ''' succeeded. A failure throws into the Catch, which logs, sets _MsgError and rethrows to the
+    ''' caller. Rows already inserted remain unless a surrounding transaction is rolled back.
     ''' </summary>
     Private Sub InsertarMenu(ByVal pMenuId As Integer, ByVal pMenuPadre As Integer, ByVal pNombre As String, ByVal pRolId As Integer, ByVal pUsuarioId As Integer)
         Dim Tran As WELVAVEX.AccesoDatos.TInsert
@@ -575,8 +574,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                         .Into("Opcion_Nombre", New WELVAVEX.AccesoDatos.TValue("Detalle"))
                         ' For Espec_Id 3 named Color this gives
                         ' "Detail/FrmEspecificacionCustomDetalle.aspx?Espec=3&Especificacion=Color".
-                        ' The name is inserted as it stands.
-                        .Into("Opcion_Url", New WELVAVEX.AccesoDatos.TValue(_RutaDetalle & "?Espec=" & _Cols.Espec_Id & "&Especificacion=" & pNombre))
+                        ' The name is escaped for the query string.
+                        .Into("Opcion_Url", New WELVAVEX.AccesoDatos.TValue(_RutaDetalle & "?Espec=" & _Cols.Espec_Id & "&Especificacion=" & System.Uri.EscapeDataString(pNombre)))
                         .Into("Opcion_Imagen", New WELVAVEX.AccesoDatos.TValue("detalle.ico"))
                         .Into("Opcion_Validar", New WELVAVEX.AccesoDatos.TValue(0))
 
@@ -615,8 +614,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                                         .Into("Opcion_Id", New WELVAVEX.AccesoDatos.TValue(1))
                                         .Into("Usuario_Id", New WELVAVEX.AccesoDatos.TValue(pUsuarioId))
 
-                                        ' The result of this last insert is not checked.
-                                        .Execute()
+                                        ' The result of this last insert is checked as well.
+                                        If Not .Execute() Then Throw New Exception(.MSG_Error)
                                     Else
                                         Throw New Exception(.MSG_Error)
                                     End If
@@ -636,15 +635,16 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
 
     ''' <summary>
-    ''' Renames the menu under module 200 only. A failed update is logged without setting _MsgError,
-    ''' while an exception sets both.
+    ''' Renames the menu under pModulo, module 200 unless given. A failed update is logged without
+    ''' setting _MsgError, while an exception sets both.
     ''' </summary>
-    Private Sub ActualizarMenu(ByVal pMenuId As Integer, ByVal pMenuNombre As String)
+    Private Sub ActualizarMenu(ByVal pMenuId As Integer, ByVal pMenuNombre As String, Optional ByVal pModulo As Long = 200)
         Dim Tran As WELVAVEX.AccesoDatos.TUpdate
         Try
 
@@ -655,7 +655,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .SetValue("Menu_Nombre", New WELVAVEX.AccesoDatos.TValue(pMenuNombre))
                 .SetValue("Menu_Nombre_Corto", New WELVAVEX.AccesoDatos.TValue(pMenuNombre))
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute() Then
@@ -669,20 +669,21 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     End Sub
 
     ''' <summary>
-    ''' Deletes under module 200 in child-first order: option permissions per user and per role,
-    ''' menu permissions per user and per role, favourites, the options, and last the Seg_Menu row
-    ''' itself. Children go first, so no stage leaves option, permission or favourite rows behind
-    ''' for a menu row that is already gone. The first failing delete throws and stops the sequence.
-    ''' Earlier deletes are only undone if the caller's transaction rolls back.
+    ''' Deletes under pModulo (module 200 unless given) in child-first order: option permissions per
+    ''' user and per role, menu permissions per user and per role, favourites, the options, and last
+    ''' the Seg_Menu row itself. Children go first, so no stage leaves option, permission or
+    ''' favourite rows behind for a menu row that is already gone. The first failing delete throws
+    ''' and stops the sequence. Earlier deletes are only undone if the caller's transaction rolls
+    ''' back.
     ''' </summary>
-    Private Function BorrarMenu(ByVal pMenuId As Integer) As Boolean
+    Private Function BorrarMenu(ByVal pMenuId As Integer, Optional ByVal pModulo As Long = 200) As Boolean
         Dim Tran As WELVAVEX.AccesoDatos.TDelete
         Try
             Tran = New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             With Tran
                 .Table = "Seg_Menu_Opciones_x_Usuario"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -692,7 +693,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Opciones_x_Rol"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -702,7 +703,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_x_Usuario"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -712,7 +713,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_x_Rol"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -722,7 +723,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Favoritos"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -732,7 +733,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Opciones"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -742,7 +743,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
                 .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
 
                 If Not .Execute Then
@@ -759,10 +760,10 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     End Function
 
     ''' <summary>
-    ''' Rows of _Data.Tables(0) are applied one by one. Each row needs Nombre and a Tipo that CInt
-    ''' can convert. Espec_Id is not taken from the row, so Modify works on whatever id _Cols
-    ''' already holds, while Insert assigns a fresh one. Results of Modify, Insert and VerificarMenu
-    ''' are not checked. An exception ends the loop with the earlier rows already written, and an
+    ''' Rows of _Data.Tables(0) are applied one by one. Each row needs Nombre and Tipo. Espec_Id is
+    ''' not taken from the row, so Modify works on whatever id _Cols already holds, while Insert
+    ''' assigns a fresh one. A failed Modify or Insert ends the loop and returns False; the result of
+    ''' VerificarMenu is not checked. An exception ends the loop with the earlier rows already written, and an
     ''' empty table returns True without doing anything.
     ''' </summary>
     Public Function ActualizarEspecificacionCustom(ByVal pRolId As Integer, _
@@ -773,12 +774,12 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             Tb = _Data.Tables(0)
             For Each Rw In Tb.Rows
                 _Cols.Nombre = Rw.Item("Nombre").ToString()
-                _Cols.Tipo = CInt(Rw.Item("Tipo"))
+                _Cols.Tipo = Rw.Item("Tipo").ToString()
 
                 If ExisteEspecificacionCustom() Then
-                    Modify()
+                    If Not Modify() Then Throw New Exception(_MsgError)
                 Else
-                    Insert()
+                    If Not Insert() Then Throw New Exception(_MsgError)
                 End If
 
                 VerificarMenu(pRolId, pUsuarioId)
@@ -978,8 +979,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     Public Function InsertMultiple_Modulo(ByVal pRol_id As Integer, ByVal pUsuario_id As Integer, _
                                            ByVal pModulo As Long, ByVal pUrl As String, ByVal pImagen As String) As Integer
         ' Same insert as InsertMultiple, but the menu goes under pModulo with the caller's URL and
-        ' image. Returns the new Espec_Id, or -1 when the insert fails. Menu failures do not
-        ' change the result.
+        ' image. Returns the new Espec_Id, or -1 when the insert fails. A failed menu insert also
+        ' returns -1.
         Dim Tran As WELVAVEX.AccesoDatos.TInsert
         Try
             _Cols.Espec_Id = GetNext_Identity()
@@ -1096,21 +1097,20 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(IdMenu))
 
             If .Open Then
-                ' The existence check above filters on pModulo. The rename and delete branches
-                ' call ActualizarMenu and BorrarMenu, which match module 200 only.
+                ' The existence check above, the rename and the delete all filter on pModulo.
                 If _Cols.Tipo = _CampoMultiple Then
                     If .RowCount = 0 Then
                         'El Menu No existe, insertar
                         InsertarMenu_Modulo(IdMenu, IdMenuPadre, _Cols.Nombre, pRolId, pUsuarioId, pModulo, pUrl, pImagen)
                     Else
                         'El Menu Existe, actualizar
-                        ActualizarMenu(IdMenu, _Cols.Nombre)
+                        ActualizarMenu(IdMenu, _Cols.Nombre, pModulo)
                     End If
                 Else
                     'Cuando el tipo es diferente de Multiple
                     If .RowCount > 0 Then
                         'Entonces se borra
-                        BorrarMenu(IdMenu)
+                        BorrarMenu(IdMenu, pModulo)
                     End If
                 End If
             Else
@@ -1192,7 +1192,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                                     .Into("Opcion_Id", New WELVAVEX.AccesoDatos.TValue(1))
                                     .Into("Usuario_Id", New WELVAVEX.AccesoDatos.TValue(pUsuarioId))
 
-                                    .Execute()
+                                    If Not .Execute() Then Throw New Exception(.MSG_Error)
                                 Else
                                     Throw New Exception(.MSG_Error)
                                 End If
@@ -1212,6 +1212,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
