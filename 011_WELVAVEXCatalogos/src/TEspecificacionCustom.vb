@@ -271,7 +271,7 @@ Public Class TEspecificacionCustom
 
     ''' <summary>
     ''' Numbers are counted separately for each company and specification pair. If the query does
-    ''' not open, this also returns 1.
+    ''' not open, an exception is thrown with the query error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -289,7 +289,7 @@ Public Class TEspecificacionCustom
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
