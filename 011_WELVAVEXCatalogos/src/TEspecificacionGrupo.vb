@@ -270,8 +270,8 @@ Public Class TEspecificacionGrupo
                 Return objQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed lookup also falls back to 1 rather than reporting an error.
-            Return 1
+            ' A failed lookup is reported as an error rather than falling back to 1.
+            Throw New Exception(objQuery.MSG_Error)
         End If
     End Function
 
