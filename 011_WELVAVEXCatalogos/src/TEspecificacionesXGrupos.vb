@@ -154,9 +154,11 @@ Public Class TEspecificacionesXGrupos
 
 
                     Else
-                        ' The return value of Remove is not checked, so a failed delete does
-                        ' not stop the loop or change the result.
-                        Remove()
+                        ' A failed delete stops the loop and returns False. Remove has already
+                        ' logged it and set _MsgError.
+                        If Not Remove() Then
+                            Return False
+                        End If
                     End If
 
                 Next
@@ -391,8 +393,10 @@ Public Class TEspecificacionesXGrupos
                         End If
                     End If
                 Else
-                    ' As in Modify, the result of Remove is ignored.
-                    Remove()
+                    ' As in Modify, a failed Remove returns False.
+                    If Not Remove() Then
+                        Return False
+                    End If
                 End If
 
                 Return True
