@@ -426,10 +426,9 @@ Public Class TEvento
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Stm As New TQuery(_Transaccion.Conexion)
-        _Stm.Selected(New TMax(New TField("A", "Emp_Id, Evento_Id"), "Maximo"))
+        _Stm.Selected(New TMax(New TField("A", "Evento_Id"), "Maximo"))
         _Stm.From(New TFrom("Evento_Encabezado", "A", True))
         _Stm.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-        _Stm.Where(New TField("A", "Evento_id"), OperadoresFiltros.Igual, New TValue(_Cols.Evento_id))
 
         If _Stm.Open Then
             ' MAX over no matching rows comes back as DBNull, so an empty result starts numbering
@@ -440,9 +439,10 @@ Public Class TEvento
                 Return CLng(_Stm.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A query that fails to open also yields 1, and no message is recorded, so the caller
-            ' cannot tell it apart from an empty table.
-            Return 1
+            ' A query that fails to open records its message and raises it to the caller.
+            Save_Msg(Me, _Stm.MSG_Error, "GetNext_Identity")
+            _MsgError = _Stm.MSG_Error
+            Throw New Exception(_Stm.MSG_Error)
         End If
     End Function
 
