@@ -47,6 +47,8 @@ Public Class TFEActividadEconomica
             Dim Instruccion As New TUpdate(_Transaccion.Conexion)
             Instruccion.Table = "FE_Actividad_Economica"
             Instruccion.SetValue("Actividad_Nombre", New TValue(_Cols.Actividad_Nombre))
+            Instruccion.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Instruccion.Where(New TField("Actividad_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Actividad_Id))
             If Instruccion.Execute() Then
                 Return True
             Else
