@@ -348,7 +348,7 @@ Public Class TFE_Identificacion_Tributaria
 
     ''' <summary>
     ''' True only when a row with the current Identificacion_Id is found. A failed query or an
-    ''' exception also yields False and logs nothing, so False does not prove the id is unused.
+    ''' exception also yields False, logged and kept in _MsgError, so False does not prove the id is unused.
     ''' </summary>
     Public Function Exists() As Boolean
         Try
@@ -364,9 +364,13 @@ Public Class TFE_Identificacion_Tributaria
                     Return False
                 End If
             Else
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, _Querys.MSG_Error, "Exists")
+                _MsgError = _Querys.MSG_Error
                 Return False
             End If
         Catch ex As Exception
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Exists")
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
