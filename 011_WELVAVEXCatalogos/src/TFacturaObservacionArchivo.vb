@@ -71,7 +71,7 @@ Public Class TFacturaObservacionArchivo
             Modify_.SetValue("Archivo_Tipo", New TValue(_Cols.Archivo_Tipo))
             Modify_.SetValue("Archivo_Valor", New TValue(_Cols.Archivo_Valor))
             Modify_.SetValue("Archivo_Tamano", New TValue(_Cols.Archivo_Tamano))
-            Modify_.SetValue("Observ_Archivo_Fec_Actualizacion", New TValue(Now))
+            Modify_.SetValue("Archivo_Fec_Actualizacion", New TValue(Now))
 
             ' Both key columns are needed to reach a single file row.
             Modify_.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
@@ -95,9 +95,9 @@ Public Class TFacturaObservacionArchivo
         Try
             Dim Sql As New TDelete(_Transaccion.Conexion)
             Sql.Table = "Factura_Observacion_Archivo"
-            ' The filter is Emp_Id alone, so every file row of that company is deleted, whatever
-            ' Archivo_Orden holds.
+            ' The filter uses Emp_Id and Archivo_Orden, so only the one file row is deleted.
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Sql.Where(New TField("Archivo_Orden"), OperadoresFiltros.Igual, New TValue(_Cols.Archivo_Orden))
 
             If Sql.Execute Then
                 Return (True)
