@@ -100,6 +100,7 @@ Public Class TFichaArticulo
                 ' 12 with factor 6 gives 2. Margins are left as they are because price and
                 ' cost are divided by the same factor, so their ratio does not change.
                 .Costo_Actual = .Costo_Actual / pFactor
+                .Ultimo_costo = .Ultimo_costo / pFactor
                 .Precio1 = .Precio1 / pFactor
                 .Precio2 = .Precio2 / pFactor
                 .Precio3 = .Precio3 / pFactor
@@ -154,6 +155,11 @@ Public Class TFichaArticulo
             Dim pPe As New Welvavex.Parametros.TParametrosEmpresa(_Transaccion.Conexion)
             If pPe.Load(CInt(pDr.Item("Emp_Id"))) Then
                 pParam = pPe.Param
+            End If
+            If pParam Is Nothing Then
+                _MsgError = "No fue posible cargar los parámetros de la empresa " & pDr.Item("Emp_Id").ToString
+                Agregar_Error(CStr(pDr.Item("Articulo_Id")))
+                Return False
             End If
 
             ' When the company does not allow multiple taxes, any tax list other than "N/A"
@@ -297,6 +303,7 @@ Public Class TFichaArticulo
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Agregar_Error(pDr.Item("Articulo_Id").ToString)
             Return False
         End Try
     End Function
