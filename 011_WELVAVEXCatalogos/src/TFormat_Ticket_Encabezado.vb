@@ -56,13 +56,14 @@ Public Class TFormat_Ticket_Encabezado
             ' Fec_Actualizacion takes the local clock time of the machine running this code.
             RG.Into("Fec_Actualizacion", Now)
             ' The header row is written before the detail lines, and a False from InsertaDetalle
-            ' does not remove that header row here.
+            ' removes that header row and any lines written for it.
             If RG.Execute Then
                 If InsertaDetalle(_Cols.Detalle, _Cols.Formato_Id) Then
                     Return True
                 Else
-                    Save_Msg(Me, RG.MSG_Error)
-                    _MsgError = RG.MSG_Error
+                    Dim MsgDetalle As String = _MsgError
+                    Remove()
+                    _MsgError = MsgDetalle
                     Return False
                 End If
             Else
@@ -92,7 +93,7 @@ Public Class TFormat_Ticket_Encabezado
             If Del.Execute Then
                 TFormat_Ticket.Col = New TRegFormat_Ticket_Encabezado
                 Dim Ins As New TInsert(_Transaccion.Conexion)
-                For Each Fila In pDt.Tables(0).Rows
+                For Each Fila In If(pDt Is Nothing, New DataTable, pDt.Tables(0)).Rows
                     ' One TInsert is reused for every row, so Clear resets the previous row's
                     ' table and values.
                     Ins.Clear()
@@ -115,6 +116,8 @@ Public Class TFormat_Ticket_Encabezado
 
 
                     If Not Ins.Execute Then
+                        Save_Msg(Me, Ins.MSG_Error, "InsertaDetalle")
+                        _MsgError = Ins.MSG_Error
                         Return False
                     End If
                 Next
@@ -126,6 +129,7 @@ Public Class TFormat_Ticket_Encabezado
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
@@ -150,8 +154,7 @@ Public Class TFormat_Ticket_Encabezado
             RG.SetValue("Fec_Actualizacion", New TValue(Now))
             RG.Where(New TField("Formato_Id"), , New TValue(_Cols.Formato_Id))
             If RG.Execute Then
-                InsertaDetalle(_Cols.Detalle, _Cols.Formato_Id)
-                Return True
+                Return InsertaDetalle(_Cols.Detalle, _Cols.Formato_Id)
             Else
                 Save_Msg(Me, RG.MSG_Error, "Modify")
                 _MsgError = RG.MSG_Error
@@ -336,6 +339,10 @@ Public Class TFormat_Ticket_Encabezado
             If Rg.Open Then
                 _Eof = Rg.RowCount <= 0
                 Clear()
+                If _Eof Then
+                    _MsgError = "No hay datos"
+                    Return Nothing
+                End If
                 Rg_Detalle.Formato_Id = Rg.Data.Rows(0)("Formato_Id")
                 Rg_Detalle.Formato_Parte = Rg.Data.Rows(0)("Formato_Parte")
                 Rg_Detalle.Formato_Linea = Rg.Data.Rows(0)("Formato_Linea")
