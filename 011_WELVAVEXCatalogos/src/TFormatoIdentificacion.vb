@@ -44,14 +44,14 @@ Public Class TFormatoIdentificacion
 
     Public Overrides Function Insert() As Boolean
         Try
+            ' The Id is assigned before the duplicate check, so an Id left from a loaded record does
+            ' not exclude that record from the check. Any Id already set on _Cols is overwritten here.
+            _Cols.Id = GetNext_Identity()
             ' A duplicate interface code raises an exception, which the Catch turns into a False
             ' result with the message in _MsgError.
             If Me.ListKey_Existe_Codigo_Interfaz() Then
                 Throw New Exception("El código de interfaz ya está registrado, verifique este dato.")
             End If
-            ' The Id is assigned only after the duplicate check has passed. Any Id already set on
-            ' _Cols is overwritten here.
-            _Cols.Id = GetNext_Identity()
             Dim m_Insert As New TInsert(_Transaccion.Conexion)
 
             m_Insert.Table = "formato_identificacion"
@@ -293,7 +293,7 @@ Public Class TFormatoIdentificacion
                 Return NextID.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(NextID.MSG_Error)
         End If
     End Function
 
@@ -317,9 +317,11 @@ Public Class TFormatoIdentificacion
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(Sql_Select.MSG_Error)
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
@@ -341,10 +343,10 @@ Public Class TFormatoIdentificacion
                     Return False
                 End If
             Else
-                Return False
+                Throw New Exception(Sql_Select.MSG_Error)
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
