@@ -31,18 +31,19 @@ Public Class TImagenFS
             End If
 
             If RemoveExist(_Cols.Emp_Id, _Cols.Nombre) Then
-                _Cols.Consecutivo = GetNext_Identity()
                 Using Conx As New SqlClient.SqlConnection(Me._Transaccion.Conexion.StringDeConexion)
 
-                    Dim cmd As New SqlClient.SqlCommand("INSERT INTO [dbo].[Imagen_FS]([Imagen],[Emp_Id],[Usuario_Id],[Fecha],[Nombre]) VALUES(@Imagen, @Emp_Id, @Usuario_Id, GETDATE(), @Nombre)", Conx)
+                    Dim cmd As New SqlClient.SqlCommand("INSERT INTO [dbo].[Imagen_FS]([Imagen],[Emp_Id],[Usuario_Id],[Fecha],[Nombre]) VALUES(@Imagen, @Emp_Id, @Usuario_Id, GETDATE(), @Nombre); SELECT @@IDENTITY", Conx)
                     cmd.Parameters.Add("@Imagen", SqlDbType.VarBinary, _Cols.Imagen.Length).Value = _Cols.Imagen
                     cmd.Parameters.Add("@Emp_Id", SqlDbType.Int).Value = _Cols.Emp_Id
                     cmd.Parameters.Add("@Usuario_Id", SqlDbType.Int).Value = _Cols.Usuario_Id
                     cmd.Parameters.Add("@Nombre", SqlDbType.VarChar).Value = _Cols.Nombre
                     cmd.Connection.Open()
-                    cmd.ExecuteNonQuery()
+                    _Cols.Consecutivo = CLng(cmd.ExecuteScalar())
                 End Using
                 Me._Transaccion.Conexion.Close()
+            Else
+                Return False
             End If
 
             Return True
@@ -78,6 +79,8 @@ Public Class TImagenFS
                     _Cols.Imagen = .Item("Imagen")
                     _Cols.Nombre = .Item("Nombre")
                 End With
+            Else
+                Throw New Exception(_vSql.MSG_Error)
             End If
 
             Return True
@@ -237,6 +240,7 @@ Public Class TImagenFS
         Catch ex As Exception
                 Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Throw
         End Try
 
         Return Valor
