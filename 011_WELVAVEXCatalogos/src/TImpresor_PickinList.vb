@@ -364,8 +364,8 @@ Public Class TImpresor_PickinList
                     result = cmd.Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                ' A failed query also gives 1.
-                result = 1
+                ' A failed query raises its error to the caller.
+                Throw New Exception(cmd.MSG_Error)
             End If
             Return (result)
         End With
