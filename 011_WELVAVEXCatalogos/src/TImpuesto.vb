@@ -238,7 +238,7 @@ Public Class TImpuesto
 
             C.AddWhen(New TValue(0), New TValue(False))
 
-            Jo1 = New TJoin(TTipoJoin.Right, "Impuesto_Exento_Cliente", "B", True)
+            Jo1 = New TJoin(TTipoJoin.Left, "Impuesto_Exento_Cliente", "B", True)
             Jo1.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             Jo1.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
             Jo1.Where(New TField("B", "Cliente_Id"), , Param.Cliente)
@@ -307,7 +307,7 @@ Public Class TImpuesto
 
             C.AddWhen(New TValue(0), New TValue(False))
 
-            Jo = New TJoin(TTipoJoin.Right, "Impuesto_Exento_Tipo_Cliente", "B", True)
+            Jo = New TJoin(TTipoJoin.Left, "Impuesto_Exento_Tipo_Cliente", "B", True)
             Jo.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             Jo.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
             Jo.Where(New TField("B", "Tipo_Id"), , Param.TipoCliente)
@@ -399,7 +399,7 @@ Public Class TImpuesto
 
             C.AddWhen(New TValue(0), New TValue(False))
 
-            Jo = New TJoin(TTipoJoin.Right, "Gasto_Impuesto", "B", True)
+            Jo = New TJoin(TTipoJoin.Left, "Gasto_Impuesto", "B", True)
             Jo.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             Jo.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
             Jo.Where(New TField("B", "Gasto_Id"), , Param.Gasto)
@@ -481,6 +481,7 @@ Public Class TImpuesto
             Sql.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
 
             If Sql.Open Then
+                Clear()
                 _Data.Tables.Add(Sql.Data)
                 _MsgError = ""
                 _Cols.Initialize()
@@ -536,6 +537,7 @@ Public Class TImpuesto
             Sql.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
 
             If Sql.Open Then
+                Clear()
                 _Data.Tables.Add(Sql.Data)
                 _MsgError = ""
                 _Cols.Initialize()
@@ -668,6 +670,7 @@ Public Class TImpuesto
     End Function
     Public Function SalvarImpuestosXArticulo(ByVal pDt As DataTable) As Boolean
         Try
+            _Transaccion.BeginTransaction()
             Dim Impart As New TImpuestoArticulo(_Transaccion.Conexion)
             Dim O As New TArticulo(_Transaccion.Conexion)
 
@@ -696,6 +699,7 @@ Public Class TImpuesto
                             Sql.Where(New TField("Emp_Id"), , O.Col.Emp_Id)
                             Sql.Where(New TField("Articulo_Id"), , O.Col.Codigo_Hijo)
                             If Not Sql.Execute Then
+                                _Transaccion.RollBack()
                                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Sql.MSG_Error, "SalvarImpuestosXArticulo")
                                 _MsgError = Sql.MSG_Error
                                 Return False
@@ -709,30 +713,35 @@ Public Class TImpuesto
                                 Impart.Col.Impuesto_Id = R("Impuesto_Id")
                                 Impart.Col.Articulo_Id = O.Col.Articulo_Id
                                 Impart.Col.Monto = R("Porcentaje")
-                                Impart.Insert()
+                                If Not Impart.Insert() Then Throw New Exception(Impart.MSG_Error)
                                 If Trim(O.Col.Codigo_Hijo) <> "" Then
                                     Impart.Col.Emp_Id = R("Emp_Id")
                                     Impart.Col.Impuesto_Id = R("Impuesto_Id")
                                     Impart.Col.Articulo_Id = O.Col.Codigo_Hijo
                                     Impart.Col.Monto = R("Porcentaje")
-                                    Impart.Insert()
+                                    If Not Impart.Insert() Then Throw New Exception(Impart.MSG_Error)
                                 End If
                             End If
                         Next
                     Else
+                        _Transaccion.RollBack()
                         WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Sql.MSG_Error, "SalvarImpuestosXArticulo")
                         _MsgError = Sql.MSG_Error
                         Return False
                     End If
                 Else
+                    _Transaccion.RollBack()
                     _MsgError = O.MSG_Error
                     Return False
                 End If
             End If
 
+            _Transaccion.Commit()
             Return True
         Catch ex As Exception
+            _Transaccion.RollBack()
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
@@ -781,6 +790,7 @@ Public Class TImpuesto
             Sql.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
             Sql.Where(New TField("B", "Impuesto_Aplica_Compra"), , New TValue(1))
             If Sql.Open Then
+                Clear()
                 _Data.Tables.Add(Sql.Data)
                 _MsgError = ""
                 Return True
