@@ -27,7 +27,7 @@ Public Class TImpuestoArticulo
     ''' <summary>
     ''' Adds the link only when ValidaTipoImpuesto finds no existing tax on the article with the
     ''' same sale flag or the same purchase flag. A refusal returns False without logging. A failed
-    ''' execute is thrown so that the catch logs it under "Insert".
+    ''' check or execute is thrown so that the catch logs it under "Insert".
     ''' </summary>
     Public Overrides Function Insert() As Boolean
         Try
@@ -438,10 +438,9 @@ Public Class TImpuestoArticulo
                         ImCompra = .Data.Rows(0).Item("Impuesto_Aplica_Compra")
                     End If
                 Else
-                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, .MSG_Error, "ValidaTipoImpuesto")
-                    _MsgError = .MSG_Error
-                    ' A failed flag lookup returns False, and Insert reads False as "no conflict".
-                    Return False
+                    ' A failed flag lookup is thrown, so Insert does not add the link unchecked
+                    ' and reports this error.
+                    Throw New Exception(.MSG_Error)
                 End If
             End With
 
@@ -485,15 +484,11 @@ Public Class TImpuestoArticulo
                     Return False
                 End If
             Else
-                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Q3.MSG_Error, "ValidaTipoImpuesto")
-                _MsgError = Q3.MSG_Error
-                Return False
+                Throw New Exception(U.MSG_Error)
             End If
 
         Catch ex As Exception
-            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
-            _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 
