@@ -232,7 +232,6 @@ Public Class TImpuestoServicio
             tsql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
             tsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             tsql.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Servicio_Id))
-            tsql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_Id))
 
             If tsql.Open Then
                 If tsql.RowCount > 0 Then
@@ -302,16 +301,15 @@ Public Class TImpuestoServicio
     End Function
 
     ''' <summary>
-    ''' Returns True when the service already has a tax whose Impuesto_Aplica_Venta matches that of
-    ''' the tax being added. For example, if the service holds tax 5 with Venta = True, adding tax 7
-    ''' with Venta = True returns True and Insert refuses it. If the tax has Venta = False, only
-    ''' existing non-sales taxes count. Any query failure returns False.
+    ''' Returns True when the tax being added applies to sales and the service already has a sales
+    ''' tax. For example, if the service holds tax 5 with Venta = True, adding tax 7
+    ''' with Venta = True returns True and Insert refuses it. If the tax has Venta = False, no
+    ''' existing taxes count. Any query failure returns False.
     ''' </summary>
     Private Function ValidaTipoImpuesto() As Boolean
         Try
             Dim tsql As New TQuery(_Transaccion.Conexion)
-            ' These stay False when the tax row is not found, so the second query then looks for
-            ' existing taxes with Venta = False.
+            ' These stay False when the tax row is not found, so no conflict is reported then.
             Dim Aplica_Venta As Boolean = False
             Dim Aplica_Compra As Boolean = False
 
@@ -329,6 +327,10 @@ Public Class TImpuestoServicio
             Else
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, tsql.MSG_Error, "ValidaTipoImpuesto")
                 _MsgError = tsql.MSG_Error
+                Return False
+            End If
+
+            If Not Aplica_Venta Then
                 Return False
             End If
 
