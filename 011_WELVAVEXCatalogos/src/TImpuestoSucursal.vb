@@ -73,6 +73,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
                                 Upd.Clear()
                             Else
                                 Save_Msg(Me, Upd.MSG_Error, "Modify")
+                                _MsgError = Upd.MSG_Error
                                 Return False
                             End If
                         Else
@@ -93,7 +94,9 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
                             End If
                         End If
                     Else
-                        Remove()
+                        If Remove() = False Then
+                            Return False
+                        End If
                     End If
                 Next
                 Return True
@@ -184,7 +187,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
     End Function
     Public Overrides Function List(ByVal Param As ParamFilter) As Boolean
         Try
-            Dim J As New TJoin(TTipoJoin.Inner_Join, "Impuesto_Sucursal", "B", True)
+            Dim J As New TJoin(TTipoJoin.Left_Join, "Impuesto_Sucursal", "B", True)
             J.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             J.Where(New TField("B", "Suc_Id"), , New TField("A", "Suc_Id"))
             J.Where(New TField("B", "Impuesto_Id"), , New TValue(Param.Id))
@@ -257,6 +260,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
                             Upd.Clear()
                         Else
                             Save_Msg(Me, Upd.MSG_Error, "Modify")
+                            _MsgError = Upd.MSG_Error
                             Return False
                         End If
                     Else
@@ -277,7 +281,9 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
                         End If
                     End If
                 Else
-                    Remove()
+                    If Remove() = False Then
+                        Return False
+                    End If
                 End If
                 Return True
             Else
@@ -309,6 +315,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
                     Upd.Clear()
                 Else
                     Save_Msg(Me, Upd.MSG_Error, "Modify")
+                    _MsgError = Upd.MSG_Error
                     Return False
                 End If
                 Return True
