@@ -251,8 +251,8 @@ Public Class TImpuesto_Cuenta_Conta
 		_Cols.Cuenta_Nombre = CStr(pRow("Impuesto_Cuenta_Nombre"))
 		_Cols.Fecha_Crea = CDate(pRow("Impuesto_Fecha_Crea"))
 		_Cols.Usuario_Crea = CLng(pRow("Impuesto_Usuario_Crea"))
-		_Cols.Fecha_Modifica = CDate(pRow("Impuesto_Fecha_Modifica"))
-		_Cols.Usuario_Modifica = CLng(pRow("Impuesto_Usuario_Modifica"))
+		If Not IsDBNull(pRow("Impuesto_Fecha_Modifica")) Then _Cols.Fecha_Modifica = CDate(pRow("Impuesto_Fecha_Modifica"))
+		If Not IsDBNull(pRow("Impuesto_Usuario_Modifica")) Then _Cols.Usuario_Modifica = CLng(pRow("Impuesto_Usuario_Modifica"))
 
 		pRow = Nothing
 
