@@ -86,6 +86,8 @@ Public Class TIncidencia
                 End If
             Else
                 Save_Msg(Me, Q.MSG_Error, "Aplicar")
+                _MsgError = Q.MSG_Error
+                Return "Error Consultando " & _MsgError
             End If
 
             Q.Clear()
