@@ -32,6 +32,9 @@ Public Class TInvPosicionY
             ' Any Posicion_Y_Id set by the caller is replaced here. Emp_Id, Suc_Id, Bodega_Id and
             ' Posicion_X_Id must be set first, because they scope the numbering.
             Me._Cols.Posicion_Y_Id = Me.GetNext_Identity
+            If Me._Cols.Posicion_Y_Id = 0 Then
+                Return False
+            End If
             oInsert.Table = "Inv_Posicion_Y"
             oInsert.Into("Emp_Id", TUtilField.GetValue(Me._Cols.Emp_Id))
             oInsert.Into("Suc_Id", TUtilField.GetValue(Me._Cols.Suc_Id))
@@ -252,8 +255,10 @@ Public Class TInvPosicionY
                 Return CLng(oList.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also gives 1, the same as an empty parent.
-            Return 1
+            ' A failed query gives 0 and leaves the text in _MsgError.
+            Save_Msg(Me, oList.MSG_Error, "GetNext_Identity")
+            Me._MsgError = oList.MSG_Error
+            Return 0
         End If
     End Function
 
