@@ -234,11 +234,14 @@ Public Class TKiosco
 
     Public Function Eliminar() As Boolean
         Try
-            ' Parameter rows keyed by this kiosk id are deleted before the kiosk row itself. The
-            ' first failure stops the sequence, so the kiosk row is never removed while its
-            ' parameters are still present. The inner message is rethrown, so it is logged twice:
-            ' once by the helper and once here.
+            ' Parameter, image, full-screen video and branch rows keyed by this kiosk id are deleted
+            ' before the kiosk row itself. The first failure stops the sequence, so the kiosk row is
+            ' never removed while its dependent rows are still present. The inner message is
+            ' rethrown, so it is logged twice: once by the helper and once here.
             If Not Eliminar_Parametro_Kiosco() Then Throw New Exception(_MsgError)
+            If Not Eliminar_Kiosco_Imagenes() Then Throw New Exception(_MsgError)
+            If Not Eliminar_Kiosco_Video_FS() Then Throw New Exception(_MsgError)
+            If Not Eliminar_Kiosco_x_Sucursal() Then Throw New Exception(_MsgError)
 
             If Not Eliminar_Kiosco() Then Throw New Exception(_MsgError)
 
