@@ -71,9 +71,10 @@ Public Class TKioscoxSucursal
                     End If
                 End If
             Else
-                ' Insert returns True when the duplicate check itself cannot be opened, even
-                ' though nothing was written.
-                Insert = True
+                ' Insert returns False when the duplicate check itself cannot be opened.
+                MENSAJES.Save_Msg(Me, Query1.MSG_Error, "Insert")
+                _MsgError = Query1.MSG_Error
+                Insert = False
             End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, "Insert")
@@ -108,9 +109,9 @@ Public Class TKioscoxSucursal
                 delete1.Table = "Kiosco_x_Sucursal"
                 delete1.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Kiosco_Id))
                 delete1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                ' Lista goes in as a field, not a bound value, so its text is written into the
-                ' IN condition as it stands, for example "3,7,12".
-                delete1.Where(New TField("Suc_Id"), OperadoresFiltros.In, New TField(_Cols.Lista))
+                ' Lista goes in as a field, not a bound value, so it is rebuilt from its
+                ' integer ids before being written into the IN condition, for example "3,7,12".
+                delete1.Where(New TField("Suc_Id"), OperadoresFiltros.In, New TField(ListaEnteros(_Cols.Lista)))
 
             End If
 
@@ -417,6 +418,15 @@ Public Class TKioscoxSucursal
             _Cols.Suc_Id = CInt(.Item("Suc_Id"))
         End With
     End Sub
+
+
+    Private Shared Function ListaEnteros(pLista As String) As String
+        Dim partes As String() = pLista.Split(","c)
+        For i As Integer = 0 To partes.Length - 1
+            partes(i) = Integer.Parse(partes(i), Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
+        Next
+        Return String.Join(",", partes)
+    End Function
 
 
     Protected Overrides Function GetNext_Identity() As Long
