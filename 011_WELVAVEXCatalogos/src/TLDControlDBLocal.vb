@@ -247,7 +247,7 @@ Public Class TLDControlDBLocal
 
     ''' <summary>
     ''' Next key is MAX(Control_Id) + 1, e.g. a highest id of 41 gives 42. An empty table yields a
-    ''' NULL maximum and so 1, and a failed query also returns 1.
+    ''' NULL maximum and so 1, and a failed query throws with the query's error message.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim SQL As New TQuery(Me._Transaccion.Conexion)
@@ -260,7 +260,7 @@ Public Class TLDControlDBLocal
                 Return SQL.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
     End Function
 
