@@ -488,7 +488,13 @@ Public Class TListaPrecios
 
                 Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
                 Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
-                Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                If Not Param.Articulos = "Todos" Then
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                Else
+                    ' All items: the detail row must be one of the items the filters in JoinArticulo keep.
+                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                End If
             Else
                 Update.Table = "PV_Lista_Precios_Detalle"
                 Update.SetValue("Detalle_Estado", New TValue("A"))
@@ -511,7 +517,14 @@ Public Class TListaPrecios
 
                 Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
                 Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
-                Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                If Not Param.Articulos = "Todos" Then
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                Else
+                    ' All items: as above, and the item must have one of the chosen suppliers.
+                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                    Update.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                End If
             End If
             ' The reactivation runs before the insert. Otherwise rows inserted in the second phase
             ' would be updated again by the first.
@@ -520,6 +533,7 @@ Public Class TListaPrecios
             Else
                 Save_Msg(Me, Update.MSG_Error, "Actualizar_Monedero_Plan_Articulos")
                 _MsgError = Update.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
 
@@ -1047,18 +1061,19 @@ Public Class TListaPrecios
     End Sub
 
     ''' <summary>
-    ''' Code 1 is checked first against every list of the company, including this one. So a customer
-    ''' already active on this same list also yields 1.
+    ''' Code 1 is checked first against every list of the company, including this one. A customer
+    ''' active only on this same list yields 2, so it is just reactivated.
     ''' </summary>
     Private Function ExisteCliente(ByVal id As Integer) As Integer
         '0: No está en ninguna lista.
         '1: Está activo en alguna lista.
-        '2: Está inactivo en esta lista.
+        '2: Está en esta lista y no activo en otra.
         Dim resultado As Integer = 0
         Try
 
             Dim Query As New TQuery(_Transaccion.Conexion)
             Query.Selected(New TField("A", "Emp_Id"))
+            Query.Selected(New TField("A", "ListaP_Id"))
             Query.From(New TFrom("PV_Lista_Precios_Clientes", "A", True))
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
             Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.opIgual, New TValue(id))
@@ -1068,7 +1083,12 @@ Public Class TListaPrecios
             ' from every list.
             If Query.Open Then
                 If Query.RowCount > 0 Then
-                    resultado = 1
+                    resultado = 2
+                    For Each fila As DataRow In Query.Data.Rows
+                        If CLng(fila("ListaP_Id")) <> CLng(_Cols.ListaP_Id) Then
+                            resultado = 1
+                        End If
+                    Next
                 Else
                     Query.Clear()
                     Query.Selected(New TField("A", "Emp_Id"))
