@@ -634,19 +634,19 @@ Public Class TListaPreciosCliente
             J.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
             If pParam.Clientes <> "Todos" Then
-                J.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.contenidoen,
+                QryUpd.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.contenidoen,
                                New TConjunto(pParam.Clientes))
             Else
-                J.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
+                QryUpd.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
 
             ' A non-empty Filtro is a set of type ids. When it is empty, the Diferente clause
             ' compares Tipo_Id with Filtro itself rather than with a type set.
             If pParam.Filtro <> String.Empty Then
-                J.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.contenidoen,
+                QryUpd.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.contenidoen,
                                New TConjunto(pParam.Filtro))
             Else
-                J.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Diferente,
+                QryUpd.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Diferente,
                                New TValue(pParam.Filtro))
             End If
 
