@@ -109,6 +109,8 @@ Public Class TListaPreciosDetalle
             pSQL.Where(New TField("Articulo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Articulo_Id))
             If Not pSQL.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, pSQL.MSG_Error, "Modify")
+                Me._MsgError = pSQL.MSG_Error
+                Return False
             End If
             Return True
         Catch ex As Exception
