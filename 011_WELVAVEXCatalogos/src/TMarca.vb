@@ -275,8 +275,8 @@ Public Class TMarca
                 Return CLng(vQuery.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' If the query fails, this also returns 1 instead of raising an error.
-            Return 1
+            ' If the query fails, an error is raised so that Insert logs it and returns False.
+            Throw New Exception(vQuery.MSG_Error)
         End If
 
     End Function
@@ -306,9 +306,11 @@ Public Class TMarca
                                                            .Nombre = A("Nombre")}).ToList
                 End If
             Else
-                ' A failed query returns Nothing here without setting _MsgError. Zero rows returns
+                ' A failed query is logged, sets _MsgError and returns Nothing. Zero rows returns
                 ' an empty list. There is no ORDER BY, so the order is whatever the database
                 ' returns.
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, vQuery.MSG_Error, "Marca_ListaEcommerce")
+                _MsgError = vQuery.MSG_Error
                 iListMarcas = Nothing
             End If
 
