@@ -55,7 +55,9 @@ Public Class TMoneda
             ' would leave the company with no local currency.
             If _Cols.Local Then
                 If Existe_Moneda_Local() = True Then
-                    Eliminar_Moneda_Local_Actual()
+                    If Not Eliminar_Moneda_Local_Actual() Then
+                        Return False
+                    End If
                 End If
                 Return Modificar_Moneda()
             Else
@@ -93,7 +95,10 @@ Public Class TMoneda
                     End If
                     Me._Transaccion.Commit()
                 Catch ex As System.Exception
-
+                    Try
+                        Me._Transaccion.Rollback()
+                    Catch
+                    End Try
                 End Try
                 Return True
             Else
@@ -395,7 +400,9 @@ Public Class TMoneda
     Public Function Establecer_Moneda_Local() As Boolean
         Try
             If Existe_Moneda_Local() = True Then
-                Eliminar_Moneda_Local_Actual()
+                If Not Eliminar_Moneda_Local_Actual() Then
+                    Return False
+                End If
             End If
             Dim oS As New WELVAVEX.AccesoDatos.TUpdate(Me._Transaccion.Conexion)
             oS.Table = "Moneda"
@@ -415,8 +422,7 @@ Public Class TMoneda
     End Function
     ''' <summary>
     ''' Assumes at least one row in _Data.Tables(0); callers check RowCount first. Nulls in name,
-    ''' symbol and flags fall back to "" or False. Codigo_Interfaz goes through CStr, which throws
-    ''' on DBNull, and the caller's catch then reports the error.
+    ''' symbol, interface code and flags fall back to "" or False.
     ''' </summary>
     Protected Overrides Sub Record_Load()
         _Cols.Initialize()
@@ -427,7 +433,7 @@ Public Class TMoneda
             _Cols.Simbolo = IIf(IsDBNull(.Item("Moneda_Simbolo")) = False, .Item("Moneda_Simbolo"), "")
             _Cols.Local = IIf(IsDBNull(.Item("Moneda_Local")) = False, .Item("Moneda_Local"), False)
             _Cols.Activa = IIf(IsDBNull(.Item("Moneda_Activa")) = False, .Item("Moneda_Activa"), False)
-            _Cols.Codigo_Interfaz = CStr(.Item("Codigo_Interfaz"))
+            _Cols.Codigo_Interfaz = IIf(IsDBNull(.Item("Codigo_Interfaz")) = False, .Item("Codigo_Interfaz"), "")
         End With
     End Sub
     ''' <summary>
