@@ -390,7 +390,7 @@ Inherits TManagerTable
                ' The applied amount is posted as Mov_Cancela, with Mov_Acumula at 0. Factura_Id
                ' carries the fee id so the movement can be traced to the fee.
                .Into("Mov_Cancela", New TField("A", "Cobro_Monto_Aplicar"))
-               .Into("Mov_origen", New TValue("'ADM'"))
+               .Into("Mov_origen", New TValue("ADM"))
                .Into("Usuario_id", New TValue(pUsuarioId))
                .Into("Monedero_Id", New TField("A", "Monedero_id"))
 
@@ -486,11 +486,15 @@ Inherits TManagerTable
            ' Set after the commit so a failed run leaves Col.Cobro_Id unchanged.
            _Cols.Cobro_Id = Bitacora_Id
 
-           Using conexion As New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
-               Dim cmdTemp As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" + TablaTempMon + "') Begin Drop Table " + TablaTempMon + " End", conexion)
-               cmdTemp.Connection.Open()
-               cmdTemp.ExecuteNonQuery()
-           End Using
+           Try
+               Using conexion As New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
+                   Dim cmdTemp As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" + TablaTempMon + "') Begin Drop Table " + TablaTempMon + " End", conexion)
+                   cmdTemp.Connection.Open()
+                   cmdTemp.ExecuteNonQuery()
+               End Using
+           Catch exDrop As Exception
+               MENSAJES.Save_Msg(Me, exDrop.Message, "Aplicar_Cobros_Administrativos")
+           End Try
 
            Return True
 
@@ -498,11 +502,15 @@ Inherits TManagerTable
 
            ' The work table is dropped first, then the rollback runs only if the transaction was
            ' started.
-           Using conexion As New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
-               Dim cmdTemp As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" + TablaTempMon + "') Begin Drop Table " + TablaTempMon + " End", conexion)
-               cmdTemp.Connection.Open()
-               cmdTemp.ExecuteNonQuery()
-           End Using
+           Try
+               Using conexion As New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
+                   Dim cmdTemp As New SqlClient.SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" + TablaTempMon + "') Begin Drop Table " + TablaTempMon + " End", conexion)
+                   cmdTemp.Connection.Open()
+                   cmdTemp.ExecuteNonQuery()
+               End Using
+           Catch exDrop As Exception
+               MENSAJES.Save_Msg(Me, exDrop.Message, "Aplicar_Cobros_Administrativos")
+           End Try
 
            If Activa_Transaccion Then
                _Transaccion.RollBack()
