@@ -415,6 +415,8 @@ Public Class TMonederoPlan
                                 End If
                             Else
                                 Save_Msg(Me, _QrySucursalesMonedero.MSG_Error, "ObtenerLocalizacion")
+                                _MsgError = _QrySucursalesMonedero.MSG_Error
+                                Return False
                             End If
 
                         Catch ex As Exception
@@ -1201,7 +1203,7 @@ Public Class TMonederoPlan
         End Try
     End Function
     ''' <summary>
-    ''' Deletes the link for one branch and plan if present; errors only leave text in _MsgError.
+    ''' Deletes the link for one branch and plan if present; errors set _MsgError and are rethrown.
     ''' </summary>
     Private Sub BorrarSucursalMonedero(ByVal pEmpId As Integer, ByVal pSucId As Integer, ByVal pPromId As Integer)
         Try
@@ -1215,12 +1217,15 @@ Public Class TMonederoPlan
                 .Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, New TValue(pPromId))
                 .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
 
-                .Execute()
+                If Not .Execute() Then
+                    Throw New Exception(_Qry.MSG_Error)
+                End If
 
             End With
 
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
     ''' <summary>
