@@ -46,7 +46,7 @@ Public Class TMonederoPlanArticulo
                 .Into("Monedero_Id", New TValue(_Cols.Monedero_Id))
                 .Into("Articulo_Id", New TValue(_Cols.Articulo_Id))
                 .Into("Monedero_Porcentaje", New TValue(_Cols.Porcentaje))
-                .Into("Monedero_Plan_Articulos", New TValue(Now))
+                .Into("Monedero_Fec_Actualizacion", New TValue(Now))
                 If .Execute Then
                     Return True
                 Else
@@ -300,7 +300,7 @@ Public Class TMonederoPlanArticulo
 
             ' Added to the update only when a supplier set is given. Prov_Id is restricted
             ' through the set in Param.Proveedores.
-            Dim TmpArticulosProv As New TJoin(TTipoJoin.LeftJoin, "Articulo_X_Proveedor", "C", True)
+            Dim TmpArticulosProv As New TJoin(TTipoJoin.Normal, "Articulo_X_Proveedor", "C", True)
 
             With TmpArticulosProv
                 .Where(New TField("C", "Prov_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Proveedores))
@@ -386,6 +386,7 @@ Public Class TMonederoPlanArticulo
                 Else
                     Save_Msg(Me, .MSG_Error, "Actualizar_Monedero_Plan_Articulos")
                     _MsgError = .MSG_Error
+                    _Transaccion.RollBack()
                     Return False
                 End If
             End With
@@ -562,7 +563,7 @@ Public Class TMonederoPlanArticulo
             End If
             ' The plan header gets mFechaAct. A failure raises an exception so the catch block
             ' rolls back the whole wizard.
-            If Not Mon.Modificar_Fecha_Monedero(mFechaAct) Then Throw New Exception(_MsgError)
+            If Not Mon.Modificar_Fecha_Monedero(mFechaAct) Then Throw New Exception(Mon.MSG_Error)
 
 
             Mon.Col.Emp_id = _Cols.Empresa_Id
@@ -572,7 +573,7 @@ Public Class TMonederoPlanArticulo
             MonSuc.Col.Empresa_Id = _Cols.Empresa_Id
 
             ' Branch rows of the plan receive the same mFechaAct as the plan header.
-            If Not MonSuc.Modificar_Sucursal_Monedero(mFechaAct) Then Throw New Exception(_MsgError)
+            If Not MonSuc.Modificar_Sucursal_Monedero(mFechaAct) Then Throw New Exception(MonSuc.MSG_Error)
 
 
             ' Every row of this plan gets mFechaAct, including rows the wizard did not match.
