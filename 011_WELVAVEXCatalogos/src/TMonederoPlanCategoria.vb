@@ -291,7 +291,6 @@ Public Class TMonederoPlanCategoria
             objDelete.Table = "Monedero_Plan_Categorias"
             objDelete.Where(New TField("Emp_id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
             objDelete.Where(New TField("Monedero_id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
-            objDelete.Where(New TField("Monedero_id"), OperadoresFiltros._Igual, _Cols.Categoria_Id)
 
 
             ' Throwing sends control to the Catch, where RollBack undoes this delete as well
@@ -395,8 +394,8 @@ Public Class TMonederoPlanCategoria
     End Function
 
     ''' <summary>
-    ''' Returns False both when no row matches and when the query fails or throws. A failure is
-    ''' only logged and does not set _MsgError.
+    ''' Returns False when no row matches. When the query fails or throws, the failure is logged
+    ''' and an exception is thrown to the caller.
     ''' </summary>
     Private Function YaFueAgregado(pEmpId As Integer, pMonederoId As Integer, pCategoriaId As String) As Boolean
         Try
@@ -413,12 +412,12 @@ Public Class TMonederoPlanCategoria
                 Return Obj.RowCount > 0
             Else
                 Metodos.Save_Msg(Me, Obj.MSG_Error, "YaFueAgregado")
-                Return False
+                Throw New Exception(Obj.MSG_Error)
             End If
 
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
-            Return False
+            Throw
         End Try
     End Function
 
