@@ -346,12 +346,14 @@ Public Class TMonederoPlanCriterio
             Else
                 Save_Msg(Me, Consulta.MSG_Error, "ListKeyXPrioridad")
                 _MsgError = Consulta.MSG_Error
+                _Cols.Initialize()
                 ListKeyXPrioridad = 0
             End If
         Catch ex As Exception
             '----------------
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            _Cols.Initialize()
             ListKeyXPrioridad = 0
             '----------------
         End Try
