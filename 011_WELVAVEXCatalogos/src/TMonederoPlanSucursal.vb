@@ -210,11 +210,13 @@ Public Class TMonederoPlanSucursal
                     Else
                         Return False
                     End If
+                Else
+                    Throw New Exception(.MSG_Error)
                 End If
             End With
             Return False
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     'AGREGA SUCURSALES PARA UN MONEDERO
@@ -233,7 +235,8 @@ Public Class TMonederoPlanSucursal
             If cmd.Execute Then
                 Return True
             Else
-                Return True
+                _MsgError = cmd.MSG_Error
+                Return False
             End If
         Catch ex As Exception
             _MsgError = ex.Message
