@@ -602,6 +602,7 @@ Public Class TMonederoTarjeta
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            _Cols.MSG = _MsgError
         End Try
     End Sub
     ''' <summary>
@@ -655,6 +656,22 @@ Public Class TMonederoTarjeta
                     objMonederoTarjeta.Selected(New TField("A", "MonederoTarj_Saldo"))
                     objMonederoTarjeta.Selected(New TField("A", "MonederoTarj_UltCompra"))
                     objMonederoTarjeta.Selected(New TField("A", "MonederoTarj_Mon_Compra"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Numero_Formulario"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Primer_Nombre"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Segundo_Nombre"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Primer_Apellido"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Segundo_Apellido"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Identificacion"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Fecha_Nacimiento"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Genero"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Nivel1"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Nivel2"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Nivel3"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Nivel4"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Telefono"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Celular"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Email"))
+                    objMonederoTarjeta.Selected(New TField("A", "Monedero_Formato_Identificacion"))
                     objMonederoTarjeta.From(New TFrom("Monedero_Tarjetas", "A", True))
                     objMonederoTarjeta.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                     objMonederoTarjeta.Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros.Igual, New TValue(pMonederoTarj_id))
@@ -687,6 +704,7 @@ Public Class TMonederoTarjeta
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            _Cols.MSG = _MsgError
 
         End Try
     End Sub
@@ -1029,7 +1047,7 @@ Public Class TMonederoTarjeta
             _Cols.UltCompra = IIf(Not IsDBNull(.Item("MonederoTarj_UltCompra")), .Item("MonederoTarj_UltCompra"), "")
             _Cols.Mon_Compra = IIf(Not IsDBNull(.Item("MonederoTarj_Mon_Compra")), .Item("MonederoTarj_Mon_Compra"), "")
             _Cols.Activa = .Item("MonederoTarj_Activa")
-            _Cols.Principal = Verifica_Tarjeta_Cliente(_Cols.Emp_id, _Cols.MonederoTarj_ClienteId)
+            _Cols.Principal = (Verifica_Existe_Tarjeta_Cliente(_Cols.Emp_id, _Cols.MonederoTarj_id) = _Cols.MonederoTarj_ClienteId)
             _Cols.Numero_Formulario = IIf(Not IsDBNull(.Item("Monedero_Numero_Formulario")), .Item("Monedero_Numero_Formulario"), "")
             _Cols.Primer_Nombre = IIf(Not IsDBNull(.Item("Monedero_Primer_Nombre")), .Item("Monedero_Primer_Nombre"), "")
             _Cols.Segundo_Nombre = IIf(Not IsDBNull(.Item("Monedero_Segundo_Nombre")), .Item("Monedero_Segundo_Nombre"), "")
