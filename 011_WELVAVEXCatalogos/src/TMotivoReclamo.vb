@@ -268,10 +268,10 @@ Public Class TMotivoReclamo
                                .Descripcion = A("Motivo_Descripcion"),
                                .AplicaEn = A("Motivo_AplicaEn"),
                                .Activo = A("Motivo_Activo"),
-                               .Fecha_Creacion = A("Motivo_Fecha_Creacion"),
-                               .Usuario_Creacion = A("Motivo_Usuario_Creacion"),
-                               .Fecha_Modificacion = A("Motivo_Fecha_Modificacion"),
-                               .Usuario_Modificacion = A("Motivo_Usuario_Modificacion")
+                               .Fecha_Creacion = IIf(Not IsDBNull(A("Motivo_Fecha_Creacion")), A("Motivo_Fecha_Creacion"), CDate("1900-01-01")),
+                               .Usuario_Creacion = IIf(Not IsDBNull(A("Motivo_Usuario_Creacion")), A("Motivo_Usuario_Creacion"), 0),
+                               .Fecha_Modificacion = IIf(Not IsDBNull(A("Motivo_Fecha_Modificacion")), A("Motivo_Fecha_Modificacion"), CDate("1900-01-01")),
+                               .Usuario_Modificacion = IIf(Not IsDBNull(A("Motivo_Usuario_Modificacion")), A("Motivo_Usuario_Modificacion"), 0)
 }).ToList
             Else
                 Throw New Exception(_Tabla.MSG_Error)
