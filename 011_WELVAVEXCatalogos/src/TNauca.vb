@@ -454,7 +454,9 @@ Public Class TNauca
                 Return MX_Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Metodos.Save_Msg(Me, MX_Q.MSG_Error, "GetNext_Identity")
+            _MsgError = MX_Q.MSG_Error
+            Throw New Exception(MX_Q.MSG_Error)
         End If
 
     End Function
