@@ -124,26 +124,29 @@ Public Class TNauca_x_Pais : Inherits TManagerTable
 
             SQl.Selected(New TField("A", "Emp_Id"))
             SQl.Selected(New TField("A", "Nauca_Id"))
+            SQl.Selected(New TField("A", "Pais_Id"))
             SQl.Selected(New TField("P", "Pais_Nombre"))
-            SQl.Selected(New TField("A", "Nauca_DAI", "DAI"))
-            SQl.Selected(New TField("A", "Nauca_Selectivo", "Selectivo"))
-            SQl.Selected(New TField("A", "Nauca_Ley6946", "Ley6946"))
-            SQl.Selected(New TField("A", "Nauca_IDA", "IDA"))
-            SQl.Selected(New TField("A", "Nauca_IFAM", "IFAM"))
-            SQl.Selected(New TField("A", "Nauca_Especifico", "Especifico"))
-            SQl.Selected(New TField("A", "Nauca_Otro", "Otro"))
-            SQl.Selected(New TField("A", "Nauca_Ganancia_Estimada", "Ganancia_Estimada"))
-            SQl.Selected(New TField("A", "Nauca_Sobretasa", "Sobretasa"))
-            SQl.Selected(New TField("A", "Nauca_Venta", "Venta"))
+            SQl.Selected(New TField("A", "Nauca_DAI"))
+            SQl.Selected(New TField("A", "Nauca_Selectivo"))
+            SQl.Selected(New TField("A", "Nauca_Ley6946"))
+            SQl.Selected(New TField("A", "Nauca_IDA"))
+            SQl.Selected(New TField("A", "Nauca_IFAM"))
+            SQl.Selected(New TField("A", "Nauca_Especifico"))
+            SQl.Selected(New TField("A", "Nauca_Otro"))
+            SQl.Selected(New TField("A", "Nauca_Ganancia_Estimada"))
+            SQl.Selected(New TField("A", "Nauca_Sobretasa"))
+            SQl.Selected(New TField("A", "Nauca_Venta"))
+            SQl.Selected(New TField("A", "Usuario_id"))
             SQl.From(New TFrom("Nauca_x_Pais", "A", True))
             SQl.From(New TFrom("Pais", "P", True))
 
             SQl.Where(New TField("A", "Pais_Id"), OperadoresFiltros.Igual, New TField("P", "Pais_Id"))
+            SQl.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             ' Emp_Id, Nauca_Id and Pais_Id together select at most one row, so Record_Load sees
             ' the single matching record.
-            SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            SQl.Where(New TField("Nauca_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nauca_Id))
-            SQl.Where(New TField("Pais_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pais_Id))
+            SQl.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQl.Where(New TField("A", "Nauca_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nauca_Id))
+            SQl.Where(New TField("A", "Pais_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pais_Id))
             If SQl.Open Then
                 If SQl.RowCount > 0 Then
                     _Eof = False
