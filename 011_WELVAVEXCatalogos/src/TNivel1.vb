@@ -309,7 +309,7 @@ Public Class TNivel1
 
     ''' <summary>
     ''' The next number is the highest Nivel1_id for the current Emp_id plus one, counted per
-    ''' company. A company with no rows, or a query that fails to open, gets 1. There is no Try
+    ''' company. A company with no rows gets 1, and a query that fails to open throws. There is no Try
     ''' here, so exceptions reach the caller.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -327,7 +327,7 @@ Public Class TNivel1
             If IsDBNull(Tb.Data.Rows(0).Item("Maximo")) Then Return 1
             Return Tb.Data.Rows(0).Item("Maximo") + 1
         Else
-            Return 1
+            Throw New Exception(Tb.MSG_Error)
         End If
 
     End Function
