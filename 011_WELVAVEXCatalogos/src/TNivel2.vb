@@ -326,8 +326,8 @@ Public Class TNivel2
                 Return obj.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1 instead of an error.
-            Return 1
+            ' A failed query raises an error carrying the query message.
+            Throw New Exception(obj.MSG_Error)
         End If
     End Function
     ''' <summary>
