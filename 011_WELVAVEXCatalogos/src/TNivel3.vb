@@ -31,7 +31,7 @@ Public Class TNivel3
             Dim Sql As New TInsert(Me._Transaccion.Conexion)
             Sql.Table = "Nivel3"
             ' Any Nivel3_id the caller set is overwritten. Col keeps the generated number, so the
-            ' caller can read the new key afterwards, even when the insert fails.
+            ' caller can read the new key afterwards, even when the insert statement fails.
             Me._Cols.Nivel3_id = GetNext_Identity()
             Sql.Into("Emp_id", New TValue(Me._Cols.Emp_id))
             Sql.Into("Nivel1_id", New TValue(Me._Cols.Nivel1_id))
@@ -431,9 +431,8 @@ Public Class TNivel3
 
         Else
 
-            ' A failed query also yields 1 rather than an error. Insert then goes ahead with that
-            ' number.
-            Return 1
+            ' A failed query raises an error, so Insert stops instead of guessing a number.
+            Throw New Exception(Sql.MSG_Error)
 
         End If
 
