@@ -233,7 +233,7 @@ Public Class TNivel4
 
                     ' Rows are read through the aliases set above. Only Nombre and Nivel4_id are
                     ' filled; the parent keys and titles keep their defaults.
-                    L = (From A In Sql.Data.Rows Select New TRegNivel4 With {.Nombre = CStr(A("Nivel")), .Nivel4_id = CInt(A("Id"))}).ToList
+                    L = (From A In Sql.Data.Rows Select New TRegNivel4 With {.Nombre = CType(IIf(Not IsDBNull(A("Nivel")), A("Nivel"), ""), String), .Nivel4_id = CInt(A("Id"))}).ToList
                 End If
             Else
                 ' Nothing means the query failed, while an empty list means no matches. Callers
