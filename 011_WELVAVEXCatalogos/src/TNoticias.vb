@@ -380,9 +380,10 @@ Public Class TNoticias
 
             Dim Delete As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             Delete.Table = "Noticias_x_Sucursal"
-            ' Only Noticias_Id filters this delete, so every branch link under that id is removed
-            ' whatever its Emp_Id. The rows of _Data.Tables(0) then become the complete new set of
-            ' links.
+            ' Noticias_Id and the Emp_Id of the first row filter this delete, so every branch link
+            ' of that news item in that company is removed. The rows of _Data.Tables(0) then become
+            ' the complete new set of links.
+            Delete.Where(New AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Data.Tables(0).Rows(0)("Emp_Id")))
             Delete.Where(New AccesoDatos.TField("Noticias_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Noticias_id))
 
             If Delete.Execute Then
@@ -438,7 +439,8 @@ Public Class TNoticias
             Query.Selected(New AccesoDatos.TField("A", "Suc_Id"))
             Query.Selected(New AccesoDatos.TField("A", "Emp_Id"))
             Query.From(New AccesoDatos.TFrom("Noticias_x_Sucursal", "A", True))
-            ' The filter is by news id alone, so links for that id under any company are returned.
+            ' The filter is by company and news id, so only links of that company are returned.
+            Query.Where(New AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             Query.Where(New AccesoDatos.TField("A", "Noticias_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
 
             If Query.Open Then
@@ -601,7 +603,7 @@ Public Class TNoticias
     ''' <summary>
     ''' The next id is the largest Noticias_Id for _Cols.Emp_id plus one, so ids are counted per
     ''' company. For example, a maximum of 7 gives 8. With no news yet, MAX is DBNull and the result
-    ''' is 1. A failed query also gives 1.
+    ''' is 1. A failed query throws an exception carrying the query's error message.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -615,7 +617,7 @@ Public Class TNoticias
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
