@@ -79,6 +79,7 @@ Public Class TObservacionGrupo
     Public Overrides Function Remove() As Boolean
         Try
             ' When the group is linked to a client, or the check itself fails, nothing is deleted.
+            _MsgError = ""
             If Not Esta_Grupo_Asociado() Then
                 Dim _BorraItem As New TObservacionXGrupos(_Transaccion.Conexion)
                 _BorraItem.Col.Emp_Id = _Cols.Emp_Id
@@ -109,6 +110,11 @@ Public Class TObservacionGrupo
                     _MsgError = "El grupo de observación se encuentra asociado a uno o más clientes."
                     Return False
                 End If
+            Else
+                If _MsgError = "" Then
+                    _MsgError = "El grupo de observación se encuentra asociado a uno o más clientes."
+                End If
+                Return False
             End If
             Return True
         Catch ex As Exception
