@@ -276,7 +276,8 @@ Public Class TObservacionGrupoEncabezado
 
         Else
 
-            Return 1
+            Save_Msg(Me, Query.MSG_Error, "GetNext_Identity")
+            Throw New Exception(Query.MSG_Error)
 
         End If
 
