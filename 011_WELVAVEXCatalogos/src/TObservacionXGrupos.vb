@@ -71,9 +71,10 @@ Public Class TObservacionXGrupos
                         End If
                     Else
                         ' Remove deletes only when ListKey finds the link, so unchecking a row
-                        ' that was never linked writes nothing. Its False result here does not
-                        ' stop the loop.
-                        Remove()
+                        ' that was never linked writes nothing. A False result from a miss does
+                        ' not stop the loop, but a failed delete or log write does.
+                        _Eof = False
+                        If Not Remove() AndAlso Not _Eof Then Throw New Exception(_MsgError)
                     End If
                 Next
                 Return True
@@ -169,7 +170,7 @@ Public Class TObservacionXGrupos
     ''' </summary>
     Public Overrides Function List(ByVal Param As ParamFilter) As Boolean
         Try
-            Dim lVirtualFobrid As TJoin = New TJoin(TTipoJoin.INNER, "Factura_Observacion_x_Grupo", "B", True)
+            Dim lVirtualFobrid As TJoin = New TJoin(TTipoJoin.LEFT, "Factura_Observacion_x_Grupo", "B", True)
             lVirtualFobrid.Where(New TField("B", "Observ_Id"), OperadoresFiltros.Igual, New TField("A", "Observ_Id"))
             lVirtualFobrid.Where(New TField("B", "GrupoObs_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' A null GrupoObs_Id from the join becomes 0 before the CASE runs, so the CASE never
