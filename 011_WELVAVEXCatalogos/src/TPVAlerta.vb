@@ -90,7 +90,7 @@ Public Class TPVAlerta
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
-            _Transaccion.Commit()
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
@@ -434,8 +434,10 @@ Public Class TPVAlerta
 
             _Cols.Alerta_Id = _Cols.Alerta_Id
             ' Tables(1) holds the rows to unlink and Tables(0) the rows to link, both keyed by
-            ' column "Id". Eliminar_Articulos commits its own transaction, so the inserts below
-            ' run after that commit. Additions happen only when the removal step succeeded.
+            ' column "Id". Eliminar_Articulos runs in the same transaction as the inserts below,
+            ' so a failure in either step undoes both. Additions happen only when the removal
+            ' step succeeded.
+            _Transaccion.BeginTransaction()
             If Eliminar_Articulos(pData.Tables(1)) Then
                 Dim Dr As DataRow
                 Dim articulo_id As String
@@ -449,8 +451,14 @@ Public Class TPVAlerta
                         End If
                     End If
                 Next
+            Else
+                Throw New Exception(_MsgError)
             End If
+            _Transaccion.Commit()
 
+            ' The audit entries are written after the commit, so the transaction above does not
+            ' cover them.
+            _Bitacora.Guardar()
             Return True
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
@@ -462,12 +470,11 @@ Public Class TPVAlerta
 
 
     ''' <summary>
-    ''' Unlinks each article in pData from Col.Alerta_Id inside its own transaction, then refreshes
-    ''' the update dates.
+    ''' Unlinks each article in pData from Col.Alerta_Id inside the caller's transaction, then
+    ''' refreshes the update dates.
     ''' </summary>
     Private Function Eliminar_Articulos(ByVal pData As DataTable) As Boolean
         Try
-            _Transaccion.BeginTransaction()
             Dim sql As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             Dim Fila As DataRow = Nothing
             ' When pData has no rows nothing is deleted, but the three update dates below are
@@ -488,19 +495,14 @@ Public Class TPVAlerta
             ' all carry the same update time.
             Dim fecha_act As Date = Now
             If Not Modificar_Fecha_PV_Alerta(fecha_act) Then
-                Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
+                Throw New Exception(_MsgError)
             End If
             If Not Modificar_Sucursal_PV_Alerta(fecha_act) Then
-                Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
+                Throw New Exception(_MsgError)
             End If
             If Not Modificar_Detalle_PV_Alerta(fecha_act) Then
-                Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
+                Throw New Exception(_MsgError)
             End If
-            _Transaccion.Commit()
-
-            ' The audit entries are written after the commit, so the transaction above does not
-            ' cover them.
-            _Bitacora.Guardar()
             Return True
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
@@ -971,7 +973,7 @@ Public Class TPVAlerta
     End Function
 
     ''' <summary>
-    ''' Errors are kept only in _MsgError; the caller gets no result.
+    ''' Errors are kept in _MsgError and passed on to the caller as an exception.
     ''' </summary>
     Private Sub InsertarAlertaXSucursal(ByVal pSucId As Integer, ByVal pAlertaId As Integer)
         Try
@@ -980,9 +982,12 @@ Public Class TPVAlerta
             sql.Into("PV_Alerta_Id", New WELVAVEX.AccesoDatos.TValue(pAlertaId))
             sql.Into("Sucursal_Id", New WELVAVEX.AccesoDatos.TValue(pSucId))
             sql.Into("PV_Alerta_Fec_Actualizacion", New WELVAVEX.AccesoDatos.TValue(Now))
-            sql.Execute()
+            If Not sql.Execute() Then
+                Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
+            End If
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
