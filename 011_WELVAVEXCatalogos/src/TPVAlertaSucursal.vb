@@ -43,9 +43,9 @@ Public Class TPVAlertaSucursal
 
       If Exec.Execute Then
         Dim Cons As New TQuery(_Transaccion.Conexion)
-        Cons.Selected(New TField("IDENT_CURRENT('PV_Alerta_Articulo')"))
+        Cons.Selected(New TField("IDENT_CURRENT('PV_Alerta_Sucursal')"))
         If Cons.Open Then
-          _Cols.Alerta_Id = Cons.Data.Rows(0).Item(0)
+          _Cols.Id = Cons.Data.Rows(0).Item(0)
         End If
         Return True
       Else
@@ -191,6 +191,9 @@ Public Class TPVAlertaSucursal
         If Cons.Open Then
 
         End If
+      Else
+        _MsgError = Exec.MSG_Error
+        Return False
       End If
 
       Return True
@@ -219,7 +222,7 @@ Public Class TPVAlertaSucursal
         ' Each row id goes to the deletion log before the delete, because the ids can't be read
         ' once the rows are gone.
         For Each item As DataRow In cons.Data.Rows
-          bitSerie.Col.Tabla_Nombre = "PV_Alerta_Articulo"
+          bitSerie.Col.Tabla_Nombre = "PV_Alerta_Sucursal"
           bitSerie.Col.Consecutivo = item.Item("PV_Alerta_Sucursal_Id")
           If Not bitSerie.Insert Then
             Throw New Exception(bitSerie.MSG_Error)
