@@ -113,6 +113,8 @@ Public Class TPVBitacoraControlExpress
         Else
           If Modify() Then
             msgRes = "IMPRIME:1"
+          Else
+            msgRes = _MsgError
           End If
         End If
       Else
