@@ -137,10 +137,11 @@ Public Class TPedidoWebEstatusDetalle : Inherits TManagerTable
             QCommand.Where(New TField("A", "PedidoWeb_Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
             QCommand.Where(New TField("A", "Prefactura_id"), OperadoresFiltros.Igual, New TValue(pPrefactura_id))
             QCommand.Where(New TField("A", "Pedidoweb_id"), OperadoresFiltros.Igual, New TValue(pProceso_id))
-            ' Detail rows B are matched to header A on Emp_id, Suc_id and Prefactura_id.
+            ' Detail rows B are matched to header A on Emp_id, Suc_id, Prefactura_id and Pedidoweb_id.
             QCommand.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             QCommand.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
             QCommand.Where(New TField("B", "Prefactura_id"), OperadoresFiltros.Igual, New TField("A", "Prefactura_id"))
+            QCommand.Where(New TField("B", "Pedidoweb_id"), OperadoresFiltros.Igual, New TField("A", "Pedidoweb_id"))
 
             If QCommand.Open Then
                 ' Unlike ListKey, this returns True even when there are no rows, so callers must
@@ -198,13 +199,12 @@ Public Class TPedidoWebEstatusDetalle : Inherits TManagerTable
     Protected Overrides Function GetNext_Identity() As Long
         Dim Max As New TQuery(_Transaccion.Conexion)
 
-        Max.Selected(New TMax(New TField("A", "-1"), "Maximo"))
+        Max.Selected(New TMax(New TField("A", "Detalle_id"), "Maximo"))
         Max.From(New TFrom("Inv_Pedido_Web_Estatus_Detalle", "A"))
         Max.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
         Max.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
         Max.Where(New TField("A", "Prefactura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_id))
         Max.Where(New TField("A", "Pedidoweb_id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedidoweb_id))
-        Max.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_id))
         ' If the query fails, this also returns 1, so a failed read looks the same as an empty
         ' set.
         If Max.Open Then
