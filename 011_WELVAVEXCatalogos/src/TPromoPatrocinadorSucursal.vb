@@ -161,7 +161,7 @@ Public Class TPromoPatrocinadorSucursal
 	
 	''' <summary>
 	''' Returns True only when the query opens and finds at least one row. A failed query or an
-	''' exception also gives False, with no message set, so the caller handles it as a missing
+	''' exception is raised to the caller, so it is not handled as a missing
 	''' link.
 	''' </summary>
 	Private Function ListDetalle_Sucursal(ByVal pPromocion_Id As Long, ByVal pSuc_Id As Long) As Boolean
@@ -177,10 +177,12 @@ Public Class TPromoPatrocinadorSucursal
 				If _Query.RowCount > 0 Then
 					Return True
 				End If
+			Else
+				Throw New Exception(_Query.MSG_Error)
 			End If
 			Return False
 		Catch ex As Exception
-			Return False
+			Throw
 		End Try
 	End Function
 	
