@@ -120,8 +120,8 @@ Public Class TPromoVolumenSucursal
 
     ''' <summary>
     ''' Checks whether one branch is stored for one promotion. Returns True only when at least one
-    ''' row matches. A query that does not open, or any exception, gives False, which the caller
-    ''' treats as "not stored".
+    ''' row matches. A query that does not open, or any exception, is raised to the caller with
+    ''' the reason in _MsgError.
     ''' </summary>
     Private Function ListDetalle_Sucursal(pPromocion_Id As Long, pSuc_Id As Long, pEmp_Id As Long) As Boolean
         Try
@@ -140,9 +140,13 @@ Public Class TPromoVolumenSucursal
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(vSql.MSG_Error)
             End If
         Catch ex As Exception
-            Return False
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Throw
         End Try
     End Function
 
