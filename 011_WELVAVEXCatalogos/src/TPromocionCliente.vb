@@ -142,12 +142,21 @@ Public Class TPromocionCliente
 	''' </summary>
 	Public Overrides Function ListKey() As Boolean
 		Try
+			Dim AliasCliente As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Cliente", "B", True)
+			With AliasCliente
+				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("B", "Cliente_Id"))
+			End With
 			Dim Sql As New TQuery(_Transaccion.Conexion)
 			Sql.Selected(New TField("A", "Emp_Id"))
+			Sql.Selected(New TField("A", "Consecutivo", "Consecutivo"))
+			Sql.Selected(New TField("A", "Promocion_Cupon_Id", "Promocion_Cupon_Id"))
+			Sql.Selected(New TField("B", "Cliente_Nombre", "Cliente_Nombre"))
 			Sql.From(New TFrom("Promocion_Cupon_Cliente", "A", True))
-			Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-			Sql.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
-			Sql.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
+			Sql.From(AliasCliente)
+			Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+			Sql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
+			Sql.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
 
 			If Sql.Open Then
 				If Sql.RowCount > 0 Then
@@ -183,7 +192,7 @@ Public Class TPromocionCliente
 			Dim Sql As New TQuery(_Transaccion.Conexion)
 			Sql.Selected(New TField("A", "Promocion_Cupon_Id", "Id"))
 			Sql.Selected(New TField("A", "Cliente_Id", "Cliente_Id"))
-			Sql.From(New TFrom("Promocion_Cupon", "A", True))
+			Sql.From(New TFrom("Promocion_Cupon_Cliente", "A", True))
 			Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
 			If Sql.Open Then
@@ -219,7 +228,7 @@ Public Class TPromocionCliente
 			'Alias   
 			Dim AliasCliente As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Cliente", "B", True)
 			With AliasCliente
-				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("B", "Cliente_Id"))
 			End With
 
@@ -240,7 +249,7 @@ Public Class TPromocionCliente
 			' A name filter matches with Como and an id filter with equality. Any other TipoFiltro
 			' lists every customer of the campaign.
 			If Param.TipoFiltro = TParam.Nombre Then
-				Sql.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+				Sql.Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
 			ElseIf Param.TipoFiltro = TParam.Id Then
 				Sql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 			End If
