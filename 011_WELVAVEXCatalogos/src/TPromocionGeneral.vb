@@ -711,7 +711,7 @@ Public Class TPromocionGeneral
     End Function
 
     ''' <summary>
-    ''' There is no return value, so a failed insert shows only in _MsgError.
+    ''' There is no return value, so a failed insert sets _MsgError and is raised to the caller.
     ''' </summary>
     Private Sub InsertarPromocionXSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer)
         Dim lQuery As TInsert
@@ -733,6 +733,7 @@ Public Class TPromocionGeneral
 
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
 
 
@@ -740,7 +741,7 @@ Public Class TPromocionGeneral
 
     ''' <summary>
     ''' Each matching Consecutivo is logged to TBitTablaBorrar before the delete, because the
-    ''' rows are gone afterwards. Failures are reported only through _MsgError.
+    ''' rows are gone afterwards. Failures set _MsgError and are raised to the caller.
     ''' </summary>
     Private Sub BorrarPromocionXSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer)
         Dim lTabla As TBitTablaBorrar
@@ -778,10 +779,13 @@ Public Class TPromocionGeneral
             lDelete.Where(New TField("Emp_Id"), OperadoresFiltros.IGUAL, New TValue(pEmpId))
             lDelete.Where(New TField("Promocion_Id"), OperadoresFiltros.IGUAL, New TValue(pPromId))
             lDelete.Where(New TField("Suc_Id"), OperadoresFiltros.IGUAL, New TValue(pSucId))
-            lDelete.Execute()
+            If Not lDelete.Execute() Then
+                Throw New Exception(lDelete.MSG_Error)
+            End If
 
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
 
     End Sub
