@@ -760,8 +760,8 @@ Public Class TPromocionPatrocinador
     End Function
 
     ''' <summary>
-    ''' The Execute result is not passed back; an exception only sets _MsgError.
-    ''' Guardar_Sucursal_Promocion still returns True afterwards.
+    ''' A failed Execute or an exception sets _MsgError and is thrown to the caller, so
+    ''' Guardar_Sucursal_Promocion returns False.
     ''' </summary>
     Private Sub InsertarPromocionXSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer)
         Try
@@ -771,15 +771,18 @@ Public Class TPromocionPatrocinador
             MyInsert.Into("Promocion_Id", New TValue(pPromId))
             MyInsert.Into("Suc_Id", New TValue(pSucId))
             MyInsert.Into("Promocion_Fec_Actualizacion", New TValue(Now))
-            MyInsert.Execute()
+            If Not MyInsert.Execute() Then
+                Throw New Exception(MyInsert.MSG_Error)
+            End If
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
     ''' <summary>
-    ''' Same contract as InsertarPromocionXSucursal: no result is returned, and errors only set
-    ''' _MsgError.
+    ''' Same contract as InsertarPromocionXSucursal: no result is returned, and failures set
+    ''' _MsgError and are thrown to the caller.
     ''' </summary>
     Private Sub BorrarPromocionXSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer)
         Try
@@ -788,9 +791,12 @@ Public Class TPromocionPatrocinador
             MyDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
             MyDelete.Where(New TField("Promocion_Id"), OperadoresFiltros.Igual, New TValue(pPromId))
             MyDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
-            MyDelete.Execute()
+            If Not MyDelete.Execute() Then
+                Throw New Exception(MyDelete.MSG_Error)
+            End If
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
@@ -924,8 +930,8 @@ Public Class TPromocionPatrocinador
             MyQuery.From(New TFrom("Promocion_Patrocinador", True))
             MyQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             MyQuery.Where(New TField("Promocion_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Promocion_Id))
-            MyQuery.WhereOR(New TWhere(New TField("Promocion_Fecha_Inicio"), OperadoresFiltros.MayorIgual, New TValue(_Cols.Fecha_Inicio)), New TWhere(New TField("Promocion_Fecha_Final"), OperadoresFiltros.MenorIgual, New TValue(_Cols.Fecha_Inicio)))
-            MyQuery.WhereOR(New TWhere(New TField("Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(_Cols.Fecha_Final)), New TWhere(New TField("Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(_Cols.Fecha_Final)))
+            MyQuery.Where(New TField("Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(_Cols.Fecha_Final))
+            MyQuery.Where(New TField("Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(_Cols.Fecha_Inicio))
 
             If MyQuery.Open Then
                 _MsgError = ""
