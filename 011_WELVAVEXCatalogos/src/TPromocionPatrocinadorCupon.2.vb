@@ -144,7 +144,7 @@ Public Class TPromocionPatrocinadorCuponArticuloCanje
             If Query.Open Then
                 Reg = (From A In Query.Data.Rows Select New TRegPromocionPatrocinadorCuponArticuloCanje With
                             {
-                                .Articulo_Nombre = A("Articulo_Nombre"),
+                                .Articulo_Nombre = If(IsDBNull(A("Articulo_Nombre")), "", A("Articulo_Nombre")),
                                 .Id = A("Promocion_Patrocinador_Cupon_Articulo_Canje_Id"),
                                 .Articulo_Id = A("Articulo_Id"),
                                 .Promocion_Id = A("Promocion_Patrocinador_Cupon_Id"),
@@ -338,7 +338,7 @@ Public Class TPromocionPatrocinadorCuponMarcaComercial
             If Query.Open Then
                 Reg = (From A In Query.Data.Rows Select New TRegPromocionPatrocinadorCuponMarcaComercial With
                             {
-                                .Marca_Comercial_Nombre = A("Marca_Nombre"),
+                                .Marca_Comercial_Nombre = If(IsDBNull(A("Marca_Nombre")), "", A("Marca_Nombre")),
                                 .Marca_Comercial = A("Marca_Comercial_Id"),
                                 .Id = A("Promocion_Patrocinador_Cupon_Marca_Comercial_Id")
                             }).ToList
