@@ -27,9 +27,11 @@ Public Class TPromocionVolumenCliente
     Public Overrides Function Insert() As Boolean
         Try
             Dim SqlInsert As New TInsert(_Transaccion.Conexion)
-            ' Promocion_Id is replaced with the next number before the statement runs, so any
-            ' value the caller set is discarded.
-            _Cols.Promocion_Id = CInt(GetNext_Identity())
+            SqlInsert.Table = "Promocion_Volumen_Cliente"
+            SqlInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
+            SqlInsert.Into("Promocion_Id", New TValue(_Cols.Promocion_Id))
+            SqlInsert.Into("Cliente_Id", New TValue(_Cols.Cliente_Id))
+            SqlInsert.Into("Promocion_Fec_Actualizacion", New TValue(Now))
             If SqlInsert.Execute() Then
                 Insert = True
             Else
