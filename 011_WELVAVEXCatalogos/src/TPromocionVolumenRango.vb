@@ -53,7 +53,15 @@ Public Class TPromocionVolumenRango
 
             Dim _sInsert As New TInsert(_Transaccion.Conexion)
 
-            Col.Promocion_Id = Me.GetNext_Identity()
+            Col.Rango_Id = Me.GetNext_Identity()
+            _sInsert.Table = "Promocion_Volumen_Rango"
+            _sInsert.Into("Emp_Id", New TValue(Col.Emp_Id))
+            _sInsert.Into("Promocion_Id", New TValue(Col.Promocion_Id))
+            _sInsert.Into("Rango_Id", New TValue(Col.Rango_Id))
+            _sInsert.Into("Rango_Cantidad", New TValue(Col.Rango_Cantidad))
+            _sInsert.Into("Rango_Cantidad_Final", New TValue(Col.Rango_Cantidad_Final))
+            _sInsert.Into("Rango_Porcentaje", New TValue(Col.Rango_Porcentaje))
+            _sInsert.Into("Promocion_Fec_Actualizacion", New TValue(Now))
 
             If _sInsert.Execute() Then
                 Return True
@@ -240,6 +248,7 @@ Public Class TPromocionVolumenRango
             _Cols.Rango_Id = .Item("Rango_Id")
             _Cols.Rango_Cantidad = .Item("Rango_Cantidad")
             _Cols.Rango_Cantidad_Final = .Item("Rango_Cantidad_FInal")
+            _Cols.Rango_Porcentaje = .Item("Rango_Porcentaje")
         End With
     End Sub
 
