@@ -287,7 +287,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
                     ' Only the first 'S' row sets the default. Any later 'S' rows are ignored.
                     For Each _Row As DataRow In _
                     Consulta.Data.Select("Calculo_Tipo = 'S'")
-                        vAplica_Impuesto = IIf(CBool(_Row("Calculo_Aplica_Impuesto")), 1, 0)
+                        If Not IsDBNull(_Row("Calculo_Aplica_Impuesto")) Then vAplica_Impuesto = IIf(CBool(_Row("Calculo_Aplica_Impuesto")), 1, 0)
                         Exit For
                     Next
                 End If
