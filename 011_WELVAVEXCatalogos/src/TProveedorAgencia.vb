@@ -366,6 +366,6 @@ Public Class TProveedorAgencia
                 Return 1
             End If
         End If
-        Return 1
+        Throw New Exception(Reg.MSG_Error)
     End Function
 End Class
