@@ -152,6 +152,7 @@ Public Class TProveedorAgenciaFtp : Inherits TManagerTable
                 .Selected(New TField("A", "Agencia_Id"))
                 .Selected(New TField("A", "FTP_Id"))
                 .Selected(New TField("A", "Agencia_FTP_URL"))
+                .Selected(New TField("A", "Agencia_Fec_Actualizacion"))
                 .From(New TFrom("Proveedor_Agencia_Ftp", "A", True))
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
@@ -296,7 +297,7 @@ Public Class TProveedorAgenciaFtp : Inherits TManagerTable
             _Cols.Agencia_Id = CInt(.Item("Agencia_Id"))
             _Cols.FTP_Id = CStr(.Item("FTP_Id"))
             _Cols.Agencia_FTP_URL = CStr(.Item("Agencia_FTP_URL"))
-            _Cols.Fec_Actualizacion = CDate(.Item("Agencia_Fec_Actualizacion"))
+            If Not IsDBNull(.Item("Agencia_Fec_Actualizacion")) Then _Cols.Fec_Actualizacion = CDate(.Item("Agencia_Fec_Actualizacion"))
         End With
 
     End Sub
