@@ -60,7 +60,7 @@ Public Class TProveedorAgenciaXSucursal : Inherits TManagerTable
             If Remove() Then
                 Return Insert()
             End If
-            Return True
+            Return False
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Update")
             _MsgError = ex.Message
