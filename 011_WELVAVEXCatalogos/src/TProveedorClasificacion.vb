@@ -337,7 +337,7 @@ Public Class TProveedorClasificacion
                 Return Sel.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sel.MSG_Error)
         End If
 
     End Function
