@@ -313,14 +313,14 @@ Public Class TProveedorContacto
 
         If Sql.Open Then
             ' MAX over no rows yields NULL, so a supplier with no contacts gets 1. If the query
-            ' cannot be opened, 1 is returned as well.
+            ' cannot be opened, an exception carrying the query error is thrown.
             If IsDBNull(Sql.Data.Rows(0).Item("Maximo")) Then
                 Return 1
             Else
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 End Class
