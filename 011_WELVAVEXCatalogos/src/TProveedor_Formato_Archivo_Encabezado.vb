@@ -46,8 +46,7 @@ Inherits TManagerTable
                 If InsertaDetalle(_Cols.Detalle, _Cols.Emp_Id, _Cols.Formato_Archivo_Id) Then
                     Return True
                 Else
-                    Save_Msg(Me, Qry.MSG_Error, "Insert")
-                    _MsgError = Qry.MSG_Error
+                    Save_Msg(Me, _MsgError, "Insert")
                     Return False
                 End If
             Else
@@ -105,6 +104,8 @@ Inherits TManagerTable
                     ' The loop stops at the first failed insert. Rows inserted before it are not
                     ' removed here.
                     If Not (InsDetalle.Execute) Then
+                        Save_Msg(Me, InsDetalle.MSG_Error, "InsertaDetalle")
+                        _MsgError = InsDetalle.MSG_Error
                         Return False
                     End If
                 Next
@@ -116,6 +117,7 @@ Inherits TManagerTable
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
@@ -133,7 +135,9 @@ Inherits TManagerTable
             Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
             Qry.Where(New TField("Formato_Archivo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Formato_Archivo_Id))
             If Qry.Execute Then
-                InsertaDetalle(_Cols.Detalle, _Cols.Emp_Id, _Cols.Formato_Archivo_Id)
+                If Not InsertaDetalle(_Cols.Detalle, _Cols.Emp_Id, _Cols.Formato_Archivo_Id) Then
+                    Return False
+                End If
                 Return True
             Else
                 Save_Msg(Me, Qry.MSG_Error, "Modify")
@@ -267,6 +271,7 @@ Inherits TManagerTable
             Me._Cols.Formato_Archivo_Id = .Item("Formato_Archivo_Id")
             Me._Cols.Formato_Archivo_Nombre = .Item("Formato_Archivo_Nombre")
             Me._Cols.Formato_Archivo_Formato = .Item("Formato_Archivo_Formato")
+            Me._Cols.Formato_Archivo_Tiene_Encabezado = .Item("Formato_Archivo_Tiene_Encabezado")
         End With
     End Sub
 
