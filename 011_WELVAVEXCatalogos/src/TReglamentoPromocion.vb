@@ -249,6 +249,8 @@ Public Class TReglamentoPromocion
             ' position could return either one. Example: moving the rule at 3 up finds the rule at
             ' 2, sets this rule to 2, then sets the neighbour to 3.
             IdPadre = ListKeyXOrden(OrdenP)
+            ' No rule above (the top one): nothing moves. A failed lookup returns False.
+            If IdPadre = 0 Then Return _Eof
 
             oUpdate = New TUpdate(_Transaccion.Conexion)
             oUpdate.Table = "Promocion_Reglamento"
@@ -283,6 +285,7 @@ Public Class TReglamentoPromocion
             ' Same order as in Subir_Nivel: find the rule at Orden + 1 first, move this rule to
             ' OrdenH, then give that rule the old Orden. IdHijo is 0 when no rule holds OrdenH.
             IdHijo = ListKeyXOrden(OrdenH)
+            If IdHijo = 0 Then Return _Eof
 
             oUpdate = New TUpdate(_Transaccion.Conexion)
             oUpdate.Table = "Promocion_Reglamento"
@@ -328,8 +331,8 @@ Public Class TReglamentoPromocion
         oDelete.Table = "Promocion_Reglamento"
         oDelete.Where(New TField("Emp_Id"), , New TValue(_Cols.Emp_Id))
         oDelete.Where(New TField("Promocion_Id"), , New TValue(_Cols.Regla_Id))
-        ' A failure is only logged. The loop keeps going and the method still returns True.
-        If (Not oDelete.Execute) Then MENSAJES.Metodos.Save_Msg(Me, oDelete.MSG_Error, "BorrarRegistro")
+        ' A failure stops the loop and the method returns False.
+        If (Not oDelete.Execute) Then Throw (New Exception(oDelete.MSG_Error))
     End Sub
     Private Sub InsertarRegistro()
         Dim oInsert As TInsert
@@ -338,7 +341,7 @@ Public Class TReglamentoPromocion
         oInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
         oInsert.Into("Promocion_Id", New TValue(_Cols.Regla_Id))
         oInsert.Into("Promocion_Orden", New TValue(_Cols.Orden))
-        If (Not oInsert.Execute()) Then MENSAJES.Metodos.Save_Msg(Me, oInsert.MSG_Error, "InsertarRegistro")
+        If (Not oInsert.Execute()) Then Throw (New Exception(oInsert.MSG_Error))
     End Sub
 
     Protected Overrides Sub Record_Load()
