@@ -260,9 +260,8 @@ Public Class TRuta
             Return cons.Data.Rows(0).Item("Maximo") + 1
          End If
       Else
-         ' A failed query also yields 1 rather than an error, and Insert then tries to insert key
-         ' (Emp_id, 1).
-         Return 1
+         ' A failed query raises its error, which Insert reports instead of trying a key.
+         Throw New Exception(cons.MSG_Error)
       End If
    End Function
 End Class
