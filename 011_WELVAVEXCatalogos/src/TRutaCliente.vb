@@ -286,7 +286,7 @@ Public Class TRutaCliente
                             If drNuevo("Id") = drActual("Id") Then
                                 blnInsertar = False
 
-                                If drNuevo("Orden") <> drActual("Orden") Then
+                                If drNuevo("Orden") <> drActual("Orden") OrElse drNuevo("Ruta_Default") Then
                                     sSql_Upd.Table = "INV_Ruta_Cliente"
                                     sSql_Upd.SetValue("Ruta_Orden", New TValue(drNuevo("Orden")))
                                     sSql_Upd.SetValue("Ruta_Fec_Actualizacion", New TValue(Now))
@@ -364,13 +364,13 @@ Public Class TRutaCliente
 
             sSql_Upd.Table = "INV_Ruta_Cliente"
 
-            ' Clears the default flag of every customer in this route. It does not touch this
-            ' customer's rows in other routes.
+            ' When this row is the default, clears the default flag of this customer's rows in
+            ' every route. Other customers in this route are not touched.
             sSql_Upd.SetValue("Ruta_Default", New TValue(False))
             sSql_Upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            sSql_Upd.Where(New TField("Ruta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Ruta_id))
+            sSql_Upd.Where(New TField("Cliente_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_id))
 
-            If Not sSql_Upd.Execute Then
+            If _Cols.Ruta_Default AndAlso Not sSql_Upd.Execute Then
                 Save_Msg(Me, sSql_Upd.MSG_Error, "Update")
                 _MsgError = sSql_Upd.MSG_Error
                 Return False
@@ -616,7 +616,7 @@ Public Class TRutaCliente
         End Try
     End Function
     ''' <summary>
-    ''' Adds its result as a table without clearing _Data. Actualizar_Clientes and
+    ''' Replaces _Data with its result as the only table. Actualizar_Clientes and
     ''' Eliminar_Clientes_Excluidos read it as Tables(0).
     ''' </summary>
     Public Function Consultar_Clientes() As Boolean
@@ -642,6 +642,7 @@ Public Class TRutaCliente
             sSql.OrdenBy(New TField("A", "Ruta_Orden"), TipoOrden.Asendente)
 
             If sSql.Open Then
+                Clear()
                 _Data.Tables.Add(sSql.Data)
                 Return True
             Else
