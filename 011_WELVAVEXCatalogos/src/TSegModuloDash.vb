@@ -82,6 +82,7 @@ Public Class TSegModuloDash
                              .Modulo_Id = DataRow("Id"),
                              .Nombre = DataRow("Nombre"),
                              .Major = DataRow("Major"),
+                             .Minor = DataRow("Minor"),
                              .Release = DataRow("Release"),
                              .Build = DataRow("Build"),
                              .Versiones_Atras = DataRow("VersionesAtras"),
