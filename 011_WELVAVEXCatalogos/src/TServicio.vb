@@ -308,9 +308,9 @@ Public Class TServicio
 
     ''' <summary>
     ''' Fills _Data with two tables. "Servicio" holds the company's services. "Servicio_Impuesto"
-    ''' holds their taxes that apply to sales at branch pSuc_id, with the percentage given twice and
-    ''' the exemption set to 0. Services whose linked taxes all lack such a branch row are removed
-    ''' from the first table.
+    ''' holds their taxes that apply to sales at branch pSuc_id, less those the customer or its type
+    ''' is exempt from, with the percentage given twice and the exemption set to 0. Services whose
+    ''' linked taxes all lack such a branch row are removed from the first table.
     ''' </summary>
     Public Function ListaImpuesto(pEmp_id As Integer, pSuc_id As Integer, pCliente_id As Integer) As Boolean
 
@@ -433,8 +433,6 @@ Public Class TServicio
 
                     If .RowCount > 0 Then
 
-                        LvQueryDetalle.Data.TableName = "Servicio_Impuesto"
-
                         'remover de la tabla principal los que están asociados en el registro
                         Dim LvAsoc As String = ""
                         Dim LvFila As Integer = 0
@@ -478,6 +476,13 @@ Public Class TServicio
                         End If
 
                     End If
+
+                    ' The exemptions are added only after the pruning, so a service is not
+                    ' dropped because the customer is exempt from its taxes.
+                    .AndExits(LvNotExists)
+                    .AndExits(LvNotExists2)
+                    If Not .Open Then Return False
+                    If .RowCount > 0 Then LvQueryDetalle.Data.TableName = "Servicio_Impuesto"
 
                     ' Copies are added in the order Servicio, then Servicio_Impuesto, so callers
                     ' find them as Tables(0) and Tables(1).
