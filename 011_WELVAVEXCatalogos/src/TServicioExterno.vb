@@ -144,7 +144,7 @@ Public Class TServicioExterno
 					.SetValue("Servicio_Nombre", New TValue(_Cols.Servicio_Nombre))
 					.SetValue("Servicio_Moneda", New TValue(_Cols.Servicio_Moneda))
 					.SetValue("Servicio_Empresa_Servicio_Nombre", New TValue(_Cols.Servicio_Empresa_Servicio_Nombre))
-					.SetValue("Servicio_Nombre_Proveedor", New TValue(_Cols.Servicio_Empresa_Servicio_Nombre))
+					.SetValue("Servicio_Nombre_Proveedor", New TValue(_Cols.Servicio_Nombre_Proveedor))
 					.SetValue("Servicio_Tipo_Monto_Permitido", New TValue(_Cols.Servicio_Tipo_Monto_Permitido))
 					.SetValue("Servicio_Monto_Minimo", New TValue(_Cols.Servicio_Monto_Minimo))
 					.SetValue("Servicio_Monto_Maximo", New TValue(_Cols.Servicio_Monto_Maximo))
@@ -931,7 +931,7 @@ Public Class TServicioExterno
 				.Where(New TField("Autorizador_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Autorizador_Id))
 
 				If .Open Then
-					If .RowCount > 0 Then
+					If .RowCount > 0 AndAlso Not IsDBNull(.Data.Rows(0).Item("Maximo")) Then
 						Return .Data.Rows(0).Item("Maximo") + 1
 					Else
 						Return 1
@@ -1129,7 +1129,7 @@ Public Class TServicioExterno
     ''' <summary>
     ''' The next key is MAX(Servicio_Id) + 1 within one Emp_Id and Autorizador_Id pair, so numbering
     ''' restarts for each authorizer. With ids 1, 2 and 5 already stored it returns 6. An authorizer
-    ''' with no services returns 1. A failed Open also returns 1, and nothing is logged.
+    ''' with no services returns 1. A failed Open raises an exception carrying the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -1152,7 +1152,7 @@ Public Class TServicioExterno
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
