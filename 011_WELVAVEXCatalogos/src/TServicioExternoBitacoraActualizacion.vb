@@ -58,11 +58,9 @@ Public Overrides Function Modify() As Boolean
 			.SetValue("Proceso_Nombre", New WELVAVEX.AccesoDatos.TValue(_Cols.Proceso_Nombre))
 			.SetValue("Proceso_Estado", New WELVAVEX.AccesoDatos.TValue(_Cols.Proceso_Estado))
 			.SetValue("Proceso_Mensaje", New WELVAVEX.AccesoDatos.TValue(_Cols.Proceso_Mensaje))
-			' The insertion time is overwritten with the current time on every update, so
-			' after a change it holds the time of the last change.
-			.SetValue("Proceso_Fec_Insercion", New WELVAVEX.AccesoDatos.TValue(Now()))
-			' Only the row with the current Bitacora_Id is changed. Every other column is
-			' replaced by the values in Col.
+			' Only the row with the current Bitacora_Id is changed. Every other column but
+			' Proceso_Fec_Insercion, which keeps the time the row was inserted, is replaced by
+			' the values in Col.
 			.Where(New WELVAVEX.AccesoDatos.TField("Bitacora_Id"),WELVAVEX.AccesoDatos.OperadoresFiltros._Igual_,New WELVAVEX.AccesoDatos.TValue(_Cols.Bitacora_Id))
 			If .Execute() Then
 				Return True
@@ -170,7 +168,10 @@ Public Overrides Function ListKey() As Boolean
    End Function
 
 Protected Overrides Sub Record_Load()
+	Dim vKey As New WELVAVEX.AccesoTablas.TRegServicioExternoBitacoraActualizacion
+	vKey.Bitacora_Id = _Cols.Bitacora_Id
 	_Cols.Initialize() 
+	_Cols.Bitacora_Id = vKey.Bitacora_Id
 		Dim rTable As System.Data.DataRow 
 	' Any null in these columns makes CType throw, because DBNull cannot be converted to
 	' Integer, String or Date.
