@@ -52,6 +52,10 @@ Public Class TServicioExternoComision
 
                 If .Execute Then
                     Return True
+                Else
+                    Save_Msg(Me, .MSG_Error, "Insert")
+                    _MsgError = .MSG_Error
+                    Return False
                 End If
             End With
 
@@ -306,6 +310,7 @@ Public Class TServicioExternoComision
             Dim Sql_Union As New TUnion(_Transaccion.Conexion)
             Dim qrya As New TQuery(_Transaccion.Conexion)
             Dim qryb As New TQuery(_Transaccion.Conexion)
+            Dim qryc As New TQuery(_Transaccion.Conexion)
 
             With qrya
                 .Selected(New TField("A", "Comision_Id"))
@@ -317,11 +322,11 @@ Public Class TServicioExternoComision
                 .Where(New TField("Emp_Id"), , New TValue(Param.Empresa))
                 .Where(New TField("Servicio_Id"), , New TValue(Param.Servicio))
                 .Where(New TField("Autorizador_Id"), , New TValue(Param.Autorizador))
-                ' First branch: an existing row whose span holds ValorMinimo at both ends
-                ' inclusive. Existing 100–500 with a new minimum of 400 matches, because 100
-                ' <= 400 and 500 >= 400.
+                ' First branch: an existing row whose span holds ValorMinimo, with the upper
+                ' end exclusive. Existing 100–500 with a new minimum of 400 matches, because 100
+                ' <= 400 and 500 > 400.
                 .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.ValorMinimo))
-                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.ValorMinimo))
+                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor_que, New TValue(Param.ValorMinimo))
 
 
             End With
@@ -336,16 +341,30 @@ Public Class TServicioExternoComision
                 .Where(New TField("Autorizador_Id"), , New TValue(Param.Autorizador))
                 ' Second branch: an existing row whose span holds ValorMaximo, with the upper
                 ' end exclusive. Existing 100–500 with a new maximum of 200 matches. A new
-                ' maximum equal to an existing minimum of 100 also matches, because 100 <=
-                ' 100.
-                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.ValorMaximo))
+                ' maximum equal to an existing minimum of 100 does not, because bands start
+                ' above their minimum.
+                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor_que, New TValue(Param.ValorMaximo))
                 .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor_que, New TValue(Param.ValorMaximo))
 
 
             End With
 
+            With qryc
+                .Selected(New TField("A", "Comision_Id"))
+
+                .From(New TFrom("Servicio_Externo_Comision", "A", True))
+
+                .Where(New TField("Emp_Id"), , New TValue(Param.Empresa))
+                .Where(New TField("Servicio_Id"), , New TValue(Param.Servicio))
+                .Where(New TField("Autorizador_Id"), , New TValue(Param.Autorizador))
+                ' Third branch: an existing row lying wholly inside the new range.
+                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.ValorMinimo))
+                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.ValorMaximo))
+            End With
+
             Sql_Union.AddSql(qrya)
             Sql_Union.AddSql(qryb)
+            Sql_Union.AddSql(qryc)
 
             If Sql_Union.Open Then
                 _Eof = (Sql_Union.RowCount <= 0)
