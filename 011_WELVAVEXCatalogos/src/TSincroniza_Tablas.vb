@@ -282,8 +282,10 @@ Public Class TSincroniza_Tablas
     ''' update per row, inside one transaction. _Data must already hold that table.
     ''' </summary>
     Public Function GuardarSincronizaciones() As Boolean
+        Dim Iniciada As Boolean = False
         Try
             Me._Transaccion.BeginTransaction()
+            Iniciada = True
             If Me._Data.Tables(0).Rows.Count > 0 Then
                 Dim ODato As New TUpdate(Me._Transaccion.Conexion)
                 Dim OFila As DataRow = Nothing
@@ -297,7 +299,7 @@ Public Class TSincroniza_Tablas
                     ODato.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(OFila.Item("Caja")))
                     ' Register and table name together select the single row to update.
                     ODato.Where(New TField("Tabla_Nombre"), OperadoresFiltros.Igual, New TValue(OFila.Item("Tabla_Nombre")))
-                    If ODato.Execute Then ODato.Clear() Else : MENSAJES.Metodos.Save_Msg(Me, ODato.MSG_Error, "GuardarSincronizaciones") : Me._MsgError = ODato.MSG_Error : Return False
+                    If ODato.Execute Then ODato.Clear() Else : MENSAJES.Metodos.Save_Msg(Me, ODato.MSG_Error, "GuardarSincronizaciones") : Me._MsgError = ODato.MSG_Error : Iniciada = False : Me._Transaccion.RollBack() : Return False
                 Next
                 Me._Transaccion.Commit()
                 Return True
@@ -309,6 +311,7 @@ Public Class TSincroniza_Tablas
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
+            If Iniciada Then Me._Transaccion.RollBack()
             Return False
         End Try
     End Function
