@@ -643,7 +643,7 @@ Public Class TSincronizacionTablas
                     _Data = Nothing
                     For Each row As DataRow In DataTablas.Rows
                         If dtTablasBorrar.ContainsKey(CStr(row("Tabla_Origen_Nombre"))) Then
-                            Sincronizar_Tablas_BorrarDatosTabla(CStr(row("Tabla_Origen_Nombre")), CStr(row("Tabla_Nombre_Consecutivo")), dtTablasBorrar(CStr(row("Tabla_Origen_Nombre"))))
+                            Sincronizar_Tablas_BorrarDatosTabla(CStr(row("Tabla_Destino_Nombre")), CStr(row("Tabla_Nombre_Consecutivo")), dtTablasBorrar(CStr(row("Tabla_Origen_Nombre"))))
                         End If
                     Next
                 End If
