@@ -389,8 +389,8 @@ Public Class TSubCategoriaArtNivel3
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, the same value as an empty group.
-            Return 1
+            ' A failed query raises its error instead of yielding an id.
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 End Class
