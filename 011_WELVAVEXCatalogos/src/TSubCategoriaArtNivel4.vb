@@ -377,6 +377,9 @@ Public Class TSubCategoriaArtNivel4
                                                                                                                   .SubCategoria3_Id = A("SubCategoria3_Id"), .SubCategoria3_Nombre = A("SubCategoria3_Nombre"),
                                                                                                                   .SubCategoria4_Id = A("Consecutivo"), .SubCategoria4_Nombre = A("SubCategoria4_Nombre")}).ToList
                     End If
+                Else
+                    Save_Msg(Me, .MSG_Error, "Lista_Id_Nombre_Niveles_Categorias")
+                    _MsgError = .MSG_Error
                 End If
             End With
             ' Reached both on a failed query and on zero rows, so callers get Nothing rather than
@@ -432,9 +435,8 @@ Public Class TSubCategoriaArtNivel4
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' A failed query also gives 1, so the caller cannot tell it apart from an empty
-                ' parent path.
-                Return 1
+                ' A failed query is thrown, so Insert logs it in its Catch and returns False.
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
