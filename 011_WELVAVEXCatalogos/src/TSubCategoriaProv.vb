@@ -273,7 +273,7 @@ Public Class TSubCategoriaProv
 
         If sql.Open Then
             ' MAX over no rows yields DBNull, so the first subcategory of a category gets 1. A
-            ' failed query also gives 1.
+            ' failed query raises an error instead.
             If IsDBNull(sql.Data.Rows(0).Item("Maximo")) Then
                 Return 1
             Else
@@ -281,7 +281,7 @@ Public Class TSubCategoriaProv
             End If
 
         Else
-            Return 1
+            Throw New Exception(sql.MSG_Error)
         End If
     End Function
 
