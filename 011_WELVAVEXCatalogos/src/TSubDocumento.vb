@@ -657,8 +657,8 @@ Public Class TSubDocumento
                 Return Query.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, which can collide with an existing subtype.
-            Return 1
+            ' A failed query raises an error carrying the query message.
+            Throw New System.Exception(Query.MSG_Error)
         End If
     End Function
 End Class
