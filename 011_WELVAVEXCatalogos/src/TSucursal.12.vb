@@ -83,8 +83,11 @@ Partial Public Class TSucursal
                 'Actualiza la propiedad Data para que pueda ser vista por el Cliente
                 Q.Data.TableName = "Proyeccion"
                 ' Unlike the other lists, _Data is not cleared here. The table named Proyeccion is
-                ' added next to any tables already held, and a second call adds another table with
-                ' the same name, which the catch turns into False.
+                ' added next to any tables already held, and a second call replaces the earlier
+                ' table with the same name.
+                If Me._Data.Tables.Contains("Proyeccion") Then
+                    Me._Data.Tables.Remove("Proyeccion")
+                End If
                 Me._Data.Tables.Add(Q.Data)
                 Return True
             Else
