@@ -93,9 +93,8 @@ Partial Public Class TSucursal
             del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
-            ' A failed delete is only saved as a message. It does not set _MsgError, and the
-            ' caller gets no result.
-            If (Not del.Execute) Then MENSAJES.Metodos.Save_Msg(Me, del.MSG_Error, "BorrarSucursalVendedor")
+            ' A failed delete throws, so it is saved as a message and sets _MsgError.
+            If (Not del.Execute) Then Throw New Exception(del.MSG_Error)
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
@@ -104,8 +103,8 @@ Partial Public Class TSucursal
 
 
     ''' <summary>
-    ''' Failures are only saved as messages, so the Vendedor update runs even if the link insert
-    ''' failed.
+    ''' A failed link insert throws, which skips the Vendedor update and sets _MsgError. A failed
+    ''' update is only saved as a message.
     ''' </summary>
     Private Sub InsertarVendedorActivo(ByVal pVendedorId As Integer)
         Try
@@ -115,7 +114,7 @@ Partial Public Class TSucursal
             ivs.Into("Suc_Id", New TValue(_Cols.Suc_Id))
             ivs.Into("Vendedor_Id", New TValue(pVendedorId))
             ivs.Into("Vendedor_Fec_Actualizacion", New TValue(Now))
-            If (Not ivs.Execute) Then MENSAJES.Metodos.Save_Msg(Me, ivs.MSG_Error, "InsertarVendedorActivo")
+            If (Not ivs.Execute) Then Throw New Exception(ivs.MSG_Error)
 
 
             Dim uv As New TUpdate(_Transaccion.Conexion)
@@ -245,6 +244,7 @@ Partial Public Class TSucursal
                     Else
                         ' Stops at the first failed insert. Rows already inserted stay in the
                         ' transaction.
+                        _MsgError = Ins.MSG_Error
                         Return False
                     End If
                 Next
@@ -253,6 +253,7 @@ Partial Public Class TSucursal
                 Return True
             End If
         Else
+            _MsgError = qry.MSG_Error
             Return False
         End If
     End Function
@@ -283,11 +284,15 @@ Partial Public Class TSucursal
                             sxr.Col.Rol_Id = qry.Data.Rows(0).Item("Rol_Padre")
 
                             ' The walk moves to the next level only when this role link was
-                            ' inserted. The upper levels' result does not change the value
-                            ' returned here.
+                            ' inserted. The upper levels' result is returned from here.
                             If (sxr.Insert) Then
-                                AsociarSucursalANivelesSuperiores(qry.Data.Rows(0).Item("Rol_Padre"), pEmp_Id, pSuc_Id)
+                                Return AsociarSucursalANivelesSuperiores(qry.Data.Rows(0).Item("Rol_Padre"), pEmp_Id, pSuc_Id)
+                            Else
+                                _MsgError = sxr.MSG_Error
+                                Return False
                             End If
+                        Else
+                            Return False
                         End If
                     Else
                         Return True

@@ -317,11 +317,15 @@ Partial Public Class TSucursal
         Try
             _Cols.Emp_Id = pEmp_Id
             _Cols.Suc_Id = pSuc_Id
+            _MsgError = ""
 
+            ' Both steps report a failure only through _MsgError.
             BorrarSucursalVendedor()
+            If _MsgError <> "" Then Return False
 
             For Each row As DataRow In pDt.Rows
                 InsertarVendedorActivo(row("Id"))
+                If _MsgError <> "" Then Return False
             Next
 
             Return True
