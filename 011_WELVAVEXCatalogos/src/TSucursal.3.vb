@@ -5,8 +5,8 @@ Partial Public Class TSucursal
     Inherits WELVAVEX.AccesoTablas.TManagerTable
 
     ''' <summary>
-    ''' Fills _Data with the company's branches and their level path, chain, type and zone. Only
-    ''' branches with a Precio_Futuro_Det_Sucursal row whose PF_Id is 0 are listed. Returns False
+    ''' Fills _Data with the company's branches and their level path, chain, type and zone. Activo
+    ''' is non-zero only for branches with a Precio_Futuro_Det_Sucursal row whose PF_Id is 0. Returns False
     ''' and sets _MsgError on failure.
     ''' </summary>
     Function ObtenerSucursalesXNivel_PrecioFuturo(ByVal Param As ParamFilter, ByVal pEmp_Id As Integer) As Boolean
@@ -61,9 +61,8 @@ Partial Public Class TSucursal
                 .Where(New TField("I", "Zona_Id"), OperadoresFiltros.Igual, New TField("E", "Zona_Id"))
             End With
 
-            ' This is an inner join, unlike the others. A branch with no PF_Id 0 row here is
-            ' dropped from the result.
-            Dim Join9 As New TJoin(TTipoJoin.Join, "Precio_Futuro_Det_Sucursal", "J", True)
+            ' A branch with no PF_Id 0 row here is kept, and its Activo reads 0.
+            Dim Join9 As New TJoin(TTipoJoin.LeftJoin, "Precio_Futuro_Det_Sucursal", "J", True)
             With Join9
                 .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("J", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
