@@ -72,7 +72,7 @@ Partial Public Class TSucursal
 
             ' Any other TipoFiltro adds no extra condition, so every permitted branch is returned.
             If Param.TipoFiltro = TParam.Codigo Then
-                Qry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+                Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 Qry.Where(New TField("Suc_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
             End If
