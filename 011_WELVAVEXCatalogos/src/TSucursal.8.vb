@@ -197,15 +197,15 @@ Partial Public Class TSucursal
             Dim Alerta_Activa = New TCase(New TIsNull(New TField("J", "Suc_Id"), New TValue(0)), New TValue("True"), "Alerta_Activa")
             Alerta_Activa.AddWhen(New TValue(0), New TValue("False"))
 
-            ' Although E is a left join, the inner join on J needs E's columns to match, so
+            ' Although E is a left join, the WHERE filter on F needs E's columns to match, so
             ' companies without branches still drop out.
             Dim Sucursal = New TJoin(TTipoJoin._Left, "Sucursal", "E", True)
             Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
             Sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros._Mayor, New TValue(0))
 
-            ' Inner join: only branches with at least one row in LDCOM_Alerta_x_Sucursal are
-            ' returned.
-            Dim Alertas = New TJoin(TTipoJoin._Inner, "LDCOM_Alerta_x_Sucursal", "J", True)
+            ' Left join: branches with no row in LDCOM_Alerta_x_Sucursal are still returned,
+            ' with a null J.Suc_Id.
+            Dim Alertas = New TJoin(TTipoJoin._Left, "LDCOM_Alerta_x_Sucursal", "J", True)
             Alertas.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("J", "Emp_Id"))
             Alertas.Where(New TField("E", "Suc_Id"), OperadoresFiltros._Igual, New TField("J", "Suc_Id"))
 
