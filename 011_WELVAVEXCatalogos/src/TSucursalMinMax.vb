@@ -174,9 +174,11 @@ Public Class TSucursalMinMax
                 Clear()
                 _Data.Tables.Add(Sql.Data)
                 _MsgError = ""
-                ' List leaves no current record, so _Cols does not keep key values from an earlier
-                ' ListKey.
+                ' List leaves no current record, so _Cols keeps only the listed company and branch,
+                ' not range values from an earlier ListKey.
                 _Cols.Initialize()
+                _Cols.Emp_Id = Param.Empresa
+                _Cols.Suc_Id = Param.Sucursal
                 Return True
             Else
                 Call Save_Msg(Me, Sql.MSG_Error, "List")
@@ -227,10 +229,10 @@ Public Class TSucursalMinMax
 
     Public Function SalvarRangos() As Boolean
         Try
-            ' The delete matches every key column currently in _Cols, so the key must be set
-            ' before saving. If Remove fails, nothing is inserted and the function ends returning
+            ' The delete matches the company and branch currently in _Cols, so they must be set
+            ' before saving. If the delete fails, nothing is inserted and the function ends returning
             ' its default False.
-            If Remove() Then
+            If RemoveSucursal() Then
                 ' Grid columns are read by the display aliases List produces, so renaming an alias
                 ' there breaks this loop.
                 For Each row As DataRow In _Data.Tables(0).Rows
@@ -254,6 +256,23 @@ Public Class TSucursalMinMax
         End Try
     End Function
 
+
+    Private Function RemoveSucursal() As Boolean
+        Try
+            Dim Sql As New AccesoDatos.TDelete(_Transaccion.Conexion)
+            Sql.Table = "Sucursal_Min_Max"
+            Sql.Where(New AccesoDatos.TField("Emp_Id"), , New AccesoDatos.TValue(_Cols.Emp_Id))
+            Sql.Where(New AccesoDatos.TField("Suc_Id"), , New AccesoDatos.TValue(_Cols.Suc_Id))
+            If Sql.Execute Then Return True
+            Call Save_Msg(Me, Sql.MSG_Error, "Remove")
+            Me._MsgError = Sql.MSG_Error
+            Return False
+        Catch ex As Exception
+            Call Save_Msg(Me, ex.Message, ex.Source)
+            Me._MsgError = ex.Message
+            Return False
+        End Try
+    End Function
 
     Protected Overrides Sub Record_Load()
         Me._Cols.Initialize()
