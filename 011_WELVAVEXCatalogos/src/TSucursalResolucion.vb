@@ -152,9 +152,9 @@ Public Class TSucursalResolucion
             SQL.SetValue("Serie_Id", New TValue(_Cols.Serie_Id))
             SQL.SetValue("Resolucion_Id", New TValue(_Cols.Resolucion_Id))
             SQL.SetValue("Resolucion_Fecha", New TValue(_Cols.Resolucion_Fecha))
-            ' Every modify resets Resolucion_Fec_Ingreso to the server time, so after an edit
-            ' it holds the last edit time.
-            SQL.SetValue("Resolucion_Fec_Ingreso", New TField("GETDATE()"))
+            ' Resolucion_Fec_Ingreso is set to its own stored value, so an edit keeps the
+            ' original entry time.
+            SQL.SetValue("Resolucion_Fec_Ingreso", New TField("Resolucion_Fec_Ingreso"))
             SQL.SetValue("Resolucion_Doc_Inicio", New TValue(_Cols.Resolucion_Doc_Inicio))
             SQL.SetValue("Resolucion_Doc_Final", New TValue(_Cols.Resolucion_Doc_Final))
             SQL.SetValue("Resolucion_Estado", New TValue(_Cols.Resolucion_Estado))
@@ -211,13 +211,18 @@ Public Class TSucursalResolucion
 
             If SQL.Open Then
 
-                ' On an empty result, True is still returned, and _Eof and _Cols keep their
-                ' previous values. Check _Eof or the loaded key before trusting _Cols.
+                ' On an empty result, _Eof is set, _Cols is reset and False is returned with
+                ' "No hay datos".
                 If SQL.RowCount > 0 Then
                     _Eof = False
                     Clear()
                     _Data.Tables.Add(SQL.Data)
                     Record_Load()
+                Else
+                    _Eof = True
+                    _MsgError = "No hay datos"
+                    _Cols.Initialize()
+                    Return False
                 End If
             Else
                 Throw New Exception(SQL.MSG_Error)
@@ -341,7 +346,7 @@ Public Class TSucursalResolucion
                     _Data.Tables.Add(SQL.Data)
                     Record_Load()
                 Else
-                    ' Unlike ListKey, an empty result marks _Eof, resets _Cols and returns
+                    ' As in ListKey, an empty result marks _Eof, resets _Cols and returns
                     ' False with "No hay datos".
                     _Eof = True
                     _MsgError = "No hay datos"
@@ -798,20 +803,22 @@ Public Class TSucursalResolucion
 
             ' This fragment is appended after the Resolucion_Id comparison, so the final
             ' condition is the Resolucion_Id match AND (start inside a row's range OR end
-            ' inside it). Single quotes in Resolucion_Id are doubled to keep the literal
+            ' inside it OR the new range enclosing it). Single quotes in Resolucion_Id are doubled to keep the literal
             ' closed. The two document numbers are concatenated as they are, so they must be
             ' numeric.
             Dim Condicion As String = "'" & Replace(_Cols.Resolucion_Id, "'", "''") & "' and " & _
                             "(  ( " & _Cols.Resolucion_Doc_Inicio & " >= A.Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Inicio & "  <= Resolucion_Doc_Final ) " & _
                             "or " & _
-                            "(  " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " <= Resolucion_Doc_Final  ) )"
+                            "(  " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " <= Resolucion_Doc_Final  ) " & _
+                            "or " & _
+                            "(  " & _Cols.Resolucion_Doc_Inicio & " <= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Final  ) )"
 
             Dim SQL As New TQuery(_Transaccion.Conexion)
 
             ' Returns how many ranges with the same company, branch, subdocument, series and
-            ' Resolucion_Id contain either endpoint of the new range. With an existing 1..100,
-            ' a new 50..150 counts 1, and 101..150 counts 0. Only endpoints are tested, so a
-            ' new 1..200 around an existing 50..100 also counts 0. The result is -1 when the
+            ' Resolucion_Id contain either endpoint of the new range or lie inside it. With an
+            ' existing 1..100, a new 50..150 counts 1, and 101..150 counts 0. A new 1..200
+            ' around an existing 50..100 counts 1. The result is -1 when the
             ' query fails, so callers must tell -1 apart from 0.
             SQL.Selected(New TCount(New TField("A", "Resolucion_Id"), "Maximo"))
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
