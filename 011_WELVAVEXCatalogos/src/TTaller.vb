@@ -336,9 +336,8 @@ Public Class TTaller
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' When the query cannot be opened, 1 is also returned, the same as for an empty
-                ' company.
-                Return 1
+                ' When the query cannot be opened, its error is raised so that the insert fails.
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
