@@ -242,7 +242,7 @@ Public Class TTallerDesperfecto : Inherits TManagerTable
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(qry.MSG_Error)
         End If
     End Function
 
