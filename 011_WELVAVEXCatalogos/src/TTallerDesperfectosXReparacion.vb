@@ -163,7 +163,8 @@ Public Class TTallerDesperfectosXReparacion
             cSql.Selected(New TField("A", "Emp_Id"))
             cSql.Selected(New TField("A", "Taller_Id"))
             cSql.Selected(New TField("A", "Reparacion_Id"))
-            cSql.Selected(New TField("A", "Casa_Id"))
+            cSql.Selected(New TField("A", "Categoria_Id"))
+            cSql.Selected(New TField("A", "Subcategoria_Id"))
             cSql.Selected(New TField("A", "Marca_Id"))
             cSql.Selected(New TField("A", "Desperfecto_Id"))
 
