@@ -67,10 +67,11 @@ Public Class TTallerEstado
     Public Overrides Function List(ByVal Param As ParamFilter) As Boolean
         Try
             Dim cSql As New TQuery(_Transaccion.Conexion)
-            ' The columns are aliased Id and Nombre, so consumers of the listed data see those
+            ' The columns are aliased Id, Nombre and Descripcion, so consumers of the listed data see those
             ' names rather than the table column names.
             cSql.Selected(New TField("A", "Estado_Id", "Id"))
             cSql.Selected(New TField("A", "Estado_Nombre", "Nombre"))
+            cSql.Selected(New TField("A", "Estado_Descripcion", "Descripcion"))
 
             cSql.From(New TFrom("Taller_Reparacion_Estados", "A", True))
 
@@ -102,9 +103,9 @@ Public Class TTallerEstado
         _Cols.Initialize()
         Row = _Data.Tables(0).Rows(0)
 
-        _Cols.Estado_Id = Row("Estado_Id")
-        _Cols.Nombre = Row("Estado_Nombre")
-        _Cols.Descripcion = Row("Estado_Descripcion")
+        _Cols.Estado_Id = Row("Id")
+        _Cols.Nombre = Row("Nombre")
+        _Cols.Descripcion = Row("Descripcion")
 
         Row = Nothing
     End Sub
@@ -127,9 +128,10 @@ Public Class TTallerEstado
                 Return cSql.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, so the caller cannot tell an error from an empty
-            ' table by the returned value.
-            Return 1
+            ' A failed query raises an error instead of returning a number.
+            Call Save_Msg(Me, cSql.MSG_Error, "GetNext_Identity")
+            _MsgError = cSql.MSG_Error
+            Throw New Exception(cSql.MSG_Error)
         End If
     End Function
 
