@@ -590,7 +590,7 @@ Public Class TTallerReparacion
                 ' Unlike Modify, comments are only rewritten when Col.Comentarios is set, so
                 ' leaving it Nothing keeps the stored ones.
                 If Not IsNothing(_Cols.Comentarios) Then
-                    If Not Insertar_Comentarios() Then Throw New Exception(.MSG_Error)
+                    If Not Insertar_Comentarios() Then Throw New Exception(_MsgError)
                 End If
 
             End With
@@ -759,9 +759,10 @@ Public Class TTallerReparacion
                 .Where(New TField("A", "Articulo_Garantia"), , New TValue(False))
                 .Where(New TField("A", "Prefactura_Id"), , New TValue(0))
 
-                ' Here the dates are compared as stored, without the text conversion used in List.
-                .Where(New TField("A", "Reparacion_Fecha"), Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TField("A", "Reparacion_Fecha"), Menor_Igual_Que, New TValue(pParam.FechaHasta))
+                ' Dates are compared as AAAAMMDD text, as in List, so FechaHasta includes the whole
+                ' day.
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Mayor_Igual_Que, New TValue(pParam.FechaDesde))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Menor_Igual_Que, New TValue(pParam.FechaHasta))
                 If pParam.Nombre <> "" Then
                     .Where(New TField("A", "Cliente_Nombre"), Contenido_A, New TConjunto(pParam.Nombre))
                 End If
@@ -782,6 +783,8 @@ Public Class TTallerReparacion
                 End If
 
                 If .Open Then
+                    _Eof = .RowCount <= 0
+                    Clear()
                     _Data.Tables.Add(.Data)
                     _MsgError = ""
                     _Cols.Initialize()
