@@ -172,6 +172,7 @@ Public Class TTallerReparacionBitacora
         _Cols.Bitacora_Id = hReg.Item("Bitacora_Id")
 
         _Cols.Usuario_Id = hReg.Item("Usuario_Id")
+        _Cols.Usuario_Nombre = hReg.Item("Usuario_Nombre")
         _Cols.Fecha = hReg.Item("Bitacora_Fecha")
         _Cols.Evento = hReg.Item("Bitacora_Evento")
 
@@ -200,8 +201,8 @@ Public Class TTallerReparacionBitacora
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' If the query fails to open, the result is also 1.
-                Return 1
+                ' If the query fails to open, its error is raised to the caller.
+                Throw New Exception(.MSG_Error)
             End If
 
         End With
