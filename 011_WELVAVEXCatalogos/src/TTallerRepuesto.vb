@@ -33,7 +33,7 @@ Public Class TTallerRepuesto
                 For Each Fila As DataRow In _Data.Tables(0).Rows
                     ' Rows the grid shows as applied are skipped because their "AP" row was
                     ' never deleted; writing them again would duplicate the part.
-                    If Fila("Estado") <> "Aplicado" Then
+                    If Not String.Equals(Convert.ToString(Fila("Estado")), "Aplicado", StringComparison.OrdinalIgnoreCase) Then
                         ox.Table = "Taller_Reparacion_Repuesto"
                         ox.Into("Emp_Id", New TValue(_Cols.Emp_Id))
                         ox.Into("Taller_Id", New TValue(_Cols.Taller_Id))
