@@ -265,8 +265,8 @@ Public Class TTallerTecnico : Inherits TManagerTable
                 Return CLng(MSql.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' If the query cannot be opened, this also returns 1.
-            Return 1
+            ' If the query cannot be opened, its error is raised to the caller.
+            Throw New Exception(MSql.MSG_Error)
         End If
     End Function
 
