@@ -318,9 +318,9 @@ Public Class TTareaDefinicion
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, which would collide with an existing task 1 if the
-            ' branch already has tasks.
-            Return 1
+            ' A failed query raises an error, so no id is returned and Insert reports the
+            ' query's message.
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 End Class
