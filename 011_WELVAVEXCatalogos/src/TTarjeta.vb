@@ -142,7 +142,8 @@ Public Class TTarjeta
 
                         _Transaccion.Commit()
                     Catch sqlex As Exception
-
+                        _Transaccion.Rollback()
+                        Throw
                     End Try
 
                 End If
