@@ -64,6 +64,10 @@ Public Class TTarjetaRango
     ''' </summary>
     Public Overrides Function Modify() As Boolean
         Try
+            If Not ValidarModify() Then
+                _MsgError = "El rango asignado presenta conflictos con otros rangos en la base de datos."
+                Return False
+            End If
             Dim cmd As New TUpdate(_Transaccion.Conexion)
             With cmd
                 .Table = "Tarjeta_Rango"
@@ -286,8 +290,8 @@ Public Class TTarjetaRango
 #End Region
 
     ''' <summary>
-    ''' Rejects a new range if any range of the same company, of any card type, has its start or its
-    ''' end inside the new range, ends included. For example, with 100–199 stored, 150–250 is
+    ''' Rejects a new range if any range of the same company, of any card type, shares at least one
+    ''' number with the new range, ends included. For example, with 100–199 stored, 150–250 is
     ''' rejected because 199 lies in it, and 200–300 passes. A failed first query returns False. If
     ''' the second query fails to open, the function ends without a Return and so also yields False.
     ''' </summary>
@@ -297,9 +301,9 @@ Public Class TTarjetaRango
             .Selected(New TValue(1, "Valor"))
             .From(New TFrom("Tarjeta_Rango", "A", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            ' First check: stored ranges whose start falls between the new start and end.
-            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
+            ' First check: stored ranges that share at least one number with the new range.
             .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros._MenoriGual, New TValue(Me._Cols.Rango_Final))
+            .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
             If .Open Then
                 If .RowCount > 0 Then
                     Return False
@@ -320,6 +324,22 @@ Public Class TTarjetaRango
                         End If
                     End If
                 End If
+            Else
+                Return False
+            End If
+        End With
+    End Function
+
+    Private Function ValidarModify() As Boolean
+        Dim cmd As New TQuery(Me._Transaccion.Conexion)
+        With cmd
+            .Selected(New TValue(1, "Valor"))
+            .From(New TFrom("Tarjeta_Rango", "A", True))
+            .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros._MenoriGual, New TValue(Me._Cols.Rango_Final))
+            .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
+            If .Open Then
+                Return .RowCount <= 1
             Else
                 Return False
             End If
