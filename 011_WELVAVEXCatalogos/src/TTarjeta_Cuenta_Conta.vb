@@ -255,8 +255,8 @@ Public Class TTarjeta_Cuenta_Conta
 
     ''' <summary>
     ''' Copies only the first row of _Data.Tables(0), which must contain at least one row. A DBNull
-    ''' value in any of these columns makes CType throw. In ListKey, that exception is caught and
-    ''' reported.
+    ''' value in a modification column leaves its initialized value; in any other column it makes
+    ''' CType throw. In ListKey, that exception is caught and reported.
     ''' </summary>
     Protected Overrides Sub Record_Load()
         _Cols.Initialize()
@@ -268,8 +268,8 @@ Public Class TTarjeta_Cuenta_Conta
         _Cols.Cuenta_Nombre = CType(Row("Tarjeta_Cuenta_Nombre"), String)
         _Cols.Fecha_Crea = CType(Row("Tarjeta_Fecha_Crea"), Date)
         _Cols.Usuario_Crea = CType(Row("Tarjeta_Usuario_Crea"), Int64)
-        _Cols.Fecha_Modifica = CType(Row("Tarjeta_Fecha_Modifica"), Date)
-        _Cols.Usuario_Modifica = CType(Row("Tarjeta_Usuario_Modifica"), Int64)
+        If Not IsDBNull(Row("Tarjeta_Fecha_Modifica")) Then _Cols.Fecha_Modifica = CType(Row("Tarjeta_Fecha_Modifica"), Date)
+        If Not IsDBNull(Row("Tarjeta_Usuario_Modifica")) Then _Cols.Usuario_Modifica = CType(Row("Tarjeta_Usuario_Modifica"), Int64)
 
         Row = Nothing
     End Sub
