@@ -382,6 +382,8 @@ Public Class TDescuentoVentaLaboratorio
                                                                     Resultado.Dia7 = A("Laboratorio_Dia7")
                                                                     Resultado.CasaId = A("Casa_Id")
                                                                     Resultado.Activo = A("Laboratorio_Activo")
+                                                                    Resultado.AcumulaMonedero = A("Laboratorio_AcumulaMonedero")
+                                                                    Resultado.RequiereRequisitos = A("Laboratorio_RequiereRequisitos")
                                                                     Resultado.GlobalDescuento = A("Laboratorio_Global")
                                                                     Return Resultado
                                                                 End Function).ToList()
@@ -466,6 +468,8 @@ Public Class TDescuentoVentaLaboratorio
                                                                     Resultado.Dia7 = A("Laboratorio_Dia7")
                                                                     Resultado.CasaId = A("Casa_Id")
                                                                     Resultado.Activo = A("Laboratorio_Activo")
+                                                                    Resultado.AcumulaMonedero = A("Laboratorio_AcumulaMonedero")
+                                                                    Resultado.RequiereRequisitos = A("Laboratorio_RequiereRequisitos")
                                                                     Resultado.GlobalDescuento = A("Laboratorio_Global")
                                                                     Return Resultado
                                                                 End Function).ToList()
