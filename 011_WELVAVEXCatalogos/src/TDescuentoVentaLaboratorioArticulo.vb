@@ -281,6 +281,7 @@ Public Class TDescuentoVentaLaboratorioArticulo
             pSqlQuery.Selected(New TField("A", "Laboratorio_Descuento_Venta_Articulo_Id"))
             pSqlQuery.Selected(New TField("A", "Laboratorio_Descuento_Venta_Id"))
             pSqlQuery.Selected(New TField("A", "Articulo_Id"))
+            pSqlQuery.Selected(New TField("A", "Laboratorio_Porcentaje"))
             pSqlQuery.From(New TFrom("Laboratorio_Descuento_Venta_Articulo", "A", True))
 
             pSqlQuery.Where(New TField("Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.DescuentoVenta))
@@ -333,7 +334,7 @@ Public Class TDescuentoVentaLaboratorioArticulo
             _Cols.Id = CInt(.Item("Laboratorio_Descuento_Venta_Articulo_Id"))
             _Cols.DescuentoVenta = CInt(.Item("Laboratorio_Descuento_Venta_Id"))
             _Cols.Articulo_Id = CStr(IIf(Not IsDBNull(.Item("Articulo_Id")), .Item("Articulo_Id"), ""))
-            _Cols.Articulo_Id = CStr(IIf(Not IsDBNull(.Item("Articulo_Id")), .Item("Articulo_Id"), 0))
+            _Cols.Porcentaje = CDbl(IIf(Not IsDBNull(.Item("Laboratorio_Porcentaje")), .Item("Laboratorio_Porcentaje"), 0))
 
         End With
     End Sub
