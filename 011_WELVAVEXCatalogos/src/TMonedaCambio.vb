@@ -151,6 +151,7 @@ Public Class TMonedaCambio
         Try
             Dim _Cons_ As New TQuery(_Transaccion.Conexion)
 
+            _Cons_.Selected(New TField("A", "Consecutivo"))
             _Cons_.Selected(New TField("A", "Emp_Id"))
             _Cons_.Selected(New TField("A", "Moneda_Id"))
             _Cons_.Selected(New TField("A", "Fecha_Id"))
@@ -194,6 +195,7 @@ Public Class TMonedaCambio
         Try
             Dim _Cons_ As New TQuery(_Transaccion.Conexion)
 
+            _Cons_.Selected(New TField("A", "Consecutivo"))
             _Cons_.Selected(New TField("A", "Emp_Id"))
             _Cons_.Selected(New TField("A", "Moneda_Id"))
             _Cons_.Selected(New TField("A", "Fecha_Id"))
@@ -369,6 +371,9 @@ Public Class TMonedaCambio
 
             _CambioOrigen = Devuelve_Diferencial(pEmp_Id, pFecha, pOrigen)
             _CambioDestino = Devuelve_Diferencial(pEmp_Id, pFecha, pDestino)
+            If _CambioOrigen < 0 Or _CambioDestino < 0 Then
+                Throw New Exception(_MsgError)
+            End If
 
             Return Aplica_Cambio(pEmp_Id, pOrigen, pDestino, _CambioOrigen, _CambioDestino, pMonto)
         Catch ex As Exception
@@ -396,7 +401,9 @@ Public Class TMonedaCambio
                 ' This call has (Integer, Integer, Date) arguments, so it binds to the private
                 ' overload that fills _Data with the rates, not back to this method. It clears the
                 ' current record and _Cols.
-                Devuelve_Diferencial(pEmp_Id, pMoneda, pFecha)
+                If Not Devuelve_Diferencial(pEmp_Id, pMoneda, pFecha) Then
+                    Throw New Exception(_MsgError)
+                End If
                 ' Rows are ordered by Fecha_Id descending, so row 0 is the latest rate on or
                 ' before pFecha. If the currency has no such rate, Rows(0) throws and the method
                 ' returns -1.
@@ -462,6 +469,7 @@ Public Class TMonedaCambio
         ' Always reads row 0. The list methods order by Fecha_Id descending, so this row is the
         ' newest rate.
         With _Data.Tables(0).Rows(0)
+            _Cols.Id = .Item("Consecutivo")
             _Cols.Emp_Id = .Item("Emp_Id")
             _Cols.Moneda_Id = .Item("Moneda_Id")
             _Cols.Fecha_Id = .Item("Fecha_Id")
