@@ -64,14 +64,18 @@ Public Class TPVAlertaArticulo
             If com.Execute() Then
 
                 ' @@IDENTITY returns the last identity this connection generated, so it is read
-                ' right after the insert to fill _Cols.Id. If this read fails, Id keeps its old
-                ' value and Insert still returns True.
+                ' right after the insert to fill _Cols.Id. If this read fails, Insert returns
+                ' False with the reason in _MsgError.
                 Dim ssql As New TQuery(_Transaccion.Conexion)
                 ssql.Selected(New TField("@@IDENTITY"))
 
                 If ssql.Open Then
                     _Cols.Id = CInt(ssql.Data.Rows(0).Item(0))
 
+                Else
+                    Save_Msg(Me, ssql.MSG_Error, "Insert")
+                    _MsgError = ssql.MSG_Error
+                    Return False
                 End If
 
                 Return True
