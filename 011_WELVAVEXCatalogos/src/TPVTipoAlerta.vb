@@ -51,12 +51,15 @@ Public Class TPVTipoAlerta
                 Return False
             End If
             ' @@IDENTITY gives the last identity this connection generated. If this query
-            ' does not open, Tipo_Alerta_Id keeps its previous value and Insert still returns
-            ' True.
+            ' does not open, Insert returns False with the reason in _MsgError.
             Dim Q1 As New TQuery(_Transaccion.Conexion)
             Q1.Selected(New TField("@@IDENTITY"))
             If Q1.Open Then
                 _Cols.Tipo_Alerta_Id = CType(Q1.Data.Rows(0)(0), Integer)
+            Else
+                Save_Msg(Me, Q1.MSG_Error, "Insert")
+                _MsgError = Q1.MSG_Error
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -128,11 +131,8 @@ Public Class TPVTipoAlerta
             ' ran.
             _Bitacora.Add("PV_Tipo_Alerta", Arg.SQL, _Cols.Emp_Id, 0, 0, 0, "")
 
-            ' The delete is committed before the audit log is saved. If Guardar then fails,
-            ' the rollback covers only the second transaction, and the row stays deleted.
-            _Transaccion.Commit()
-
-            _Transaccion.BeginTransaction()
+            ' The delete and the audit log are committed together. If Guardar fails,
+            ' the rollback also undoes the delete.
             If Not _Bitacora.Guardar Then Throw New Exception(_Bitacora.MSG_Error)
             _Transaccion.Commit()
 
@@ -307,7 +307,7 @@ Public Class TPVTipoAlerta
     ''' <summary>
     ''' True means "refuse". A matching row counts only when its ID differs from the current
     ''' one. For example, if type 5 holds priority 3, saving type 5 with priority 3 passes, but
-    ''' type 7 with priority 3 is refused. The lookup has no Emp_Id condition and compares only
+    ''' type 7 with priority 3 is refused. The lookup is limited to the current Emp_Id and compares only
     ''' the first row returned. An exception also returns True, so a failed check blocks the
     ''' write.
     ''' </summary>
@@ -316,6 +316,7 @@ Public Class TPVTipoAlerta
             Dim Q1 As New TQuery(_Transaccion.Conexion)
             Q1.Selected(New TField("A", "PV_Tipo_Alerta_Id"))
             Q1.From(New TFrom("PV_Tipo_Alerta", "A", True))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             Q1.Where(New TField("A", "PV_Tipo_Alerta_Prioridad"), OperadoresFiltros.Igual, New TValue(_Cols.Prioridad))
             If Q1.Open Then
                 If Q1.RowCount > 0 Then
