@@ -248,7 +248,7 @@ Public Class TPromoPatrocinadorCuponTipoClienteComercial
     Public Function Insertar_Lista_TipoCliente(ByVal pListaTipo As List(Of TRegPromocionPatrocinadorCuponTipoCliente)) As Boolean
         Try
             For Each S In pListaTipo
-                ' A lookup error also counts as not linked, so an active entry is then inserted.
+                ' A lookup error stops the loop and returns False.
                 If ListDetalle_TipoCliente(S.Promocion_Id, S.Tipo_Cliente) = False Then 'INSERTANDO
                     If S.Activo = True Then
                         ' Insert and Remove act on _Cols, so the entry has to be assigned to it
@@ -277,8 +277,8 @@ Public Class TPromoPatrocinadorCuponTipoClienteComercial
     End Function
 
     ''' <summary>
-    ''' Returns True only when a row exists for the pair. Query errors and exceptions return False
-    ''' and are not logged.
+    ''' Returns True only when a row exists for the pair. Query errors and exceptions are passed to
+    ''' the caller and are not logged.
     ''' </summary>
     Private Function ListDetalle_TipoCliente(ByVal pPromoId As Long, ByVal pTipoCliente As Long) As Boolean
         Try
@@ -299,11 +299,11 @@ Public Class TPromoPatrocinadorCuponTipoClienteComercial
                     Return False
                 End If
             Else
-                Return False
+                Throw New Exception(_Qry.MSG_Error)
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function
