@@ -739,7 +739,7 @@ Public Class TPromocionPatrocinadorCupon
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion())
 
-        Query.Selected(New TMax(New TField("A", "Promocion_Id"), "Maximo"))
+        Query.Selected(New TMax(New TField("A", "Promocion_Patrocinador_Cupon_Id"), "Maximo"))
         Query.From(New TFrom("Promocion_Patrocinador_Cupon", "A", True))
         Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
 
