@@ -791,16 +791,17 @@ Public Class TPromocionVolumen
             PInsert.Into("Suc_Id", New TValue(pSucId))
             PInsert.Into("Promocion_Fec_Actualizacion", New TValue(Now()))
 
-            PInsert.Execute()
+            If Not PInsert.Execute() Then Throw New Exception(PInsert.MSG_Error)
 
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
     ''' <summary>
-    ''' The audit record and the delete run inside the caller's transaction. Errors are caught
-    ''' here and kept only in _MsgError.
+    ''' The audit record and the delete run inside the caller's transaction. Errors are kept in
+    ''' _MsgError and passed on to the caller.
     ''' </summary>
     Private Sub BorrarPromocionXSucursal(ByVal pEmpId As Integer, ByVal pSucId As Integer, ByVal pPromId As Integer)
         Try
@@ -828,9 +829,10 @@ Public Class TPromocionVolumen
             PDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
             PDelete.Where(New TField("Promocion_Id"), OperadoresFiltros.Igual, New TValue(pPromId))
             PDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
-            PDelete.Execute()
+            If Not PDelete.Execute() Then Throw New Exception(PDelete.MSG_Error)
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 
