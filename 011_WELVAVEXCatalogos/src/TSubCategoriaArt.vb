@@ -662,7 +662,6 @@ Public Class TSubCategoriaArt
                 .Selected(New ld.AccesoDatos.TField("C", "Categoria_Id", "Id"))
                 .Selected(New ld.AccesoDatos.TField("C", "Categoria_Nombre", "Nombre"))
                 .From(New ld.AccesoDatos.TFrom("Categoria_Articulo", "C", True))
-                .From(New ld.AccesoDatos.TFrom("SubCategoria_Articulo", "S", True))
                 .Where(New ld.AccesoDatos.TField("C", "Emp_Id"), OperadoresFiltros.Igual, New ld.AccesoDatos.TValue(pEmpresa))
             End With
             With _SqlSubCat
@@ -767,7 +766,7 @@ Public Class TSubCategoriaArt
             End If
             Return _Sql.Data.Rows(0).Item("Maximo") + 1
         Else
-            Return 1
+            Throw New Exception(_Sql.MSG_Error)
         End If
     End Function
 End Class
