@@ -996,7 +996,8 @@ Public Class TPromocionVolumen
 
     ''' <summary>
     ''' The next id is counted per company as MAX(Promocion_Id) + 1. For example, a stored
-    ''' maximum of 41 gives 42. A company with no promotions gets 1, and so does a failed query.
+    ''' maximum of 41 gives 42. A company with no promotions gets 1. A failed query raises its
+    ''' error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Pquery As New TQuery(_Transaccion.Conexion)
@@ -1012,7 +1013,7 @@ Public Class TPromocionVolumen
             End If
             Return Pquery.Data.Rows(0)("Maximo") + 1
         End If
-        Return 1
+        Throw New Exception(Pquery.MSG_Error)
     End Function
 
 End Class

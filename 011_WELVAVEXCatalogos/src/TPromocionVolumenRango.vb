@@ -254,8 +254,8 @@ Public Class TPromocionVolumenRango
 
     ''' <summary>
     ''' Next range number within one company and promotion: the highest Rango_Id plus one, for
-    ''' example existing 1, 2 and 5 give 6. With no ranges MAX is NULL and 1 is returned, and 1
-    ''' is also returned when the query cannot open.
+    ''' example existing 1, 2 and 5 give 6. With no ranges MAX is NULL and 1 is returned. A
+    ''' query that cannot open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _sQuery As New TQuery(_Transaccion.Conexion)
@@ -272,7 +272,7 @@ Public Class TPromocionVolumenRango
                 Return (_sQuery.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(_sQuery.MSG_Error)
         End If
     End Function
 

@@ -573,9 +573,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
                 Return X.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, and the error is not recorded in the error
-            ' message.
-            Return 1
+            Throw New Exception(X.MSG_Error)
         End If
 
     End Function

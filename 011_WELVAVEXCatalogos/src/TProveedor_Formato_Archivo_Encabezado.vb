@@ -289,8 +289,7 @@ Inherits TManagerTable
                 Return (odtTemp.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            Throw New Exception(odtTemp.MSG_Error)
         End If
     End Function
 

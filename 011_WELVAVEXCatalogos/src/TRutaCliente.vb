@@ -230,7 +230,7 @@ Public Class TRutaCliente
     End Function
     ''' <summary>
     ''' Next visiting position in the route: MAX(Ruta_Orden) + 1. An empty route yields NULL and so
-    ''' 1. A failed query also returns 1.
+    ''' 1. A failed query raises its error.
     ''' </summary>
     Public Function GetNext_Identity_Unitario() As Long
 
@@ -249,7 +249,7 @@ Public Class TRutaCliente
             End If
         End If
 
-        Return 1
+        Throw New Exception(sSql.MSG_Error)
 
     End Function
     Public Function Actualizar_Clientes(ByVal pDatos As DataSet) As Boolean

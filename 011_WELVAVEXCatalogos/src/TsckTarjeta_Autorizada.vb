@@ -571,14 +571,14 @@ Public Class TsckTarjeta_Autorizada
             If .Open() Then
                 If Not IsDBNull(.Data.Rows(0).Item("Maximo")) Then
                     ' Numbering is per Entidad, Emp, TipoDoc, Suc, Caja and Factura. If 1, 2 and 3
-                    ' exist, the next is 4. When no rows exist, or when the query fails, the
-                    ' result is 1.
+                    ' exist, the next is 4. When no rows exist the result is 1; a failed query
+                    ' raises its error.
                     Return .Data.Rows(0).Item("Maximo") + 1
                 Else
                     Return 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
 
