@@ -261,7 +261,7 @@ Public Class TFacturaObservacionArchivo
 
     ''' <summary>
     ''' The next Archivo_Orden is the company's highest value plus one, e.g. rows 1, 2 and 4 give 5.
-    ''' A company with no rows, or a query that does not open, gives 1.
+    ''' A company with no rows gives 1; a query that does not open throws its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(_Transaccion.Conexion)
@@ -277,7 +277,7 @@ Public Class TFacturaObservacionArchivo
             End If
         End If
 
-        Return (1)
+        Throw New Exception(Sql.MSG_Error)
     End Function
 #End Region
 

@@ -213,7 +213,7 @@ Public Class TFacturaObservacionColumna
 
     ''' <summary>
     ''' The next Observ_Columna_Id is the note's highest id plus one, e.g. ids 1 and 3 give 4. A
-    ''' note with no columns, or a query that does not open, gives 1.
+    ''' note with no columns gives 1; a query that does not open throws its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(_Transaccion.Conexion)
@@ -230,7 +230,7 @@ Public Class TFacturaObservacionColumna
             End If
         End If
 
-        Return (1)
+        Throw New Exception(Sql.MSG_Error)
     End Function
 #End Region
 

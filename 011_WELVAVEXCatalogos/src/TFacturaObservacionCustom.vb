@@ -377,7 +377,7 @@ Public Class TFacturaObservacionCustom
 
     ''' <summary>
     ''' Numbers are assigned per company and remark as the current maximum plus one, e.g. existing
-    ''' ids 1, 2 and 7 give 8. An empty set (MAX returns null) and a failed query both yield 1.
+    ''' ids 1, 2 and 7 give 8. An empty set (MAX returns null) yields 1; a failed query throws.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim tSql As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -393,7 +393,7 @@ Public Class TFacturaObservacionCustom
                     GetNext_Identity = tSql.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                GetNext_Identity = 1
+                Throw New Exception(tSql.MSG_Error)
             End If
         End With
     End Function

@@ -251,7 +251,7 @@ Public Class TFacturaTipo
 
     ''' <summary>
     ''' Numbers are counted per company: highest Factura_Tipo_id for Emp_id plus one. For example,
-    ''' ids 1, 2 and 5 give 6. A company with no rows gets 1, and so does a failed query.
+    ''' ids 1, 2 and 5 give 6. A company with no rows gets 1; a failed query throws its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Q As New TQuery(_Transaccion.Conexion)
@@ -267,7 +267,7 @@ Public Class TFacturaTipo
                 Return Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Q.MSG_Error)
         End If
     End Function
 #End Region

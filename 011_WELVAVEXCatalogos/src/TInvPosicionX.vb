@@ -285,8 +285,8 @@ Public Class TInvPosicionX
                     Return Tabla.Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                ' If the query cannot be opened, 1 is returned as well.
-                Return 1
+                ' If the query cannot be opened, its error is thrown.
+                Throw New Exception(Tabla.MSG_Error)
             End If
         End With
 

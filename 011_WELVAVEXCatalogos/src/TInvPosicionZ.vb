@@ -440,8 +440,8 @@ Public Class TInvPosicionZ
                 Return Query.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also returns 1, the same as an empty column.
-            Return 1
+            ' A failed query throws its error.
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 End Class
