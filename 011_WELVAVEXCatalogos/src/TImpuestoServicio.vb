@@ -28,8 +28,8 @@ Public Class TImpuestoServicio
         Try
             Dim tIns As New TInsert(_Transaccion.Conexion)
 
-            ' Insert proceeds only when ValidaTipoImpuesto returns False. That covers both "no
-            ' conflicting tax" and a failed validation query.
+            ' Insert proceeds only when ValidaTipoImpuesto returns False, that is no conflicting
+            ' tax. A failed validation query is thrown into the Catch below.
             If ValidaTipoImpuesto() <> True Then
                 tIns.Table = "PV_Servicio_Impuesto"
 
@@ -304,7 +304,7 @@ Public Class TImpuestoServicio
     ''' Returns True when the tax being added applies to sales and the service already has a sales
     ''' tax. For example, if the service holds tax 5 with Venta = True, adding tax 7
     ''' with Venta = True returns True and Insert refuses it. If the tax has Venta = False, no
-    ''' existing taxes count. Any query failure returns False.
+    ''' existing taxes count. Any query failure is thrown to Insert.
     ''' </summary>
     Private Function ValidaTipoImpuesto() As Boolean
         Try
@@ -325,9 +325,7 @@ Public Class TImpuestoServicio
                     Aplica_Compra = tsql.Data.Rows(0).Item("Impuesto_Aplica_Compra")
                 End If
             Else
-                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, tsql.MSG_Error, "ValidaTipoImpuesto")
-                _MsgError = tsql.MSG_Error
-                Return False
+                Throw New Exception(tsql.MSG_Error)
             End If
 
             If Not Aplica_Venta Then
@@ -356,14 +354,10 @@ Public Class TImpuestoServicio
                     Return False
                 End If
             Else
-                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, tsql.MSG_Error, "ValidaTipoImpuesto")
-                _MsgError = tsql.MSG_Error
-                Return False
+                Throw New Exception(tsql.MSG_Error)
             End If
         Catch ex As Exception
-            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
-            _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 
