@@ -188,7 +188,6 @@ Public Class TImpuestoServicio
             tsql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
             tsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             tsql.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Servicio_Id))
-            tsql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_Id))
 
             If tsql.Open Then
                 ' An empty result still returns True. Callers check _Eof to tell that no rows came
