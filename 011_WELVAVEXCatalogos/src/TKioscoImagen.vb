@@ -57,8 +57,7 @@ Public Class TKioscoImagen
     End Function
     ''' <summary>
     ''' Returns True when the kiosco already has at least one row with this Imagen_Uso. If the query
-    ''' fails it returns False and leaves the reason in _MsgError, so Insert treats a failed lookup
-    ''' the same as no image found.
+    ''' fails the reason is left in _MsgError and thrown, so Insert does not add the image unchecked.
     ''' </summary>
     Public Function ExisteImagenFondo(pImagen_Uso As String, pKiosco_Id As Integer) As Boolean
         Dim BanderaBoton As Boolean = False
@@ -81,6 +80,7 @@ Public Class TKioscoImagen
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Throw
         End Try
         Return BanderaBoton
     End Function
