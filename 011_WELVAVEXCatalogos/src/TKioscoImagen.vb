@@ -206,8 +206,9 @@ Public Class TKioscoImagen
 
                 If .Open Then
                     If .RowCount > 0 Then
-                        ' The table is added without Clear, so any earlier tables stay ahead of
-                        ' it. An empty result still returns True.
+                        ' Clear first so the new table is Tables(0). An empty result still returns
+                        ' True.
+                        Clear()
                         _Data.Tables.Add(Query.Data)
                         _MsgError = ""
 
@@ -298,6 +299,7 @@ Public Class TKioscoImagen
 
                 If .Open Then
                     If .RowCount > 0 Then
+                        Clear()
                         _Data.Tables.Add(Query.Data)
                         Return True
                     Else
