@@ -253,8 +253,8 @@ Public Class TKioscoxSucursal
             If Query1.Open Then
                 If Query1.RowCount > 0 Then
 
-                    ' Clear is not called first, so this table is added after any table
-                    ' already in _Data, and code reading Tables(0) may see an earlier result.
+                    ' Clear first so this table is Tables(0), not one of an earlier result.
+                    Clear()
                     _Data.Tables.Add(Query1.Data)
 
                     Empresas_x_Kiosco = True
@@ -347,8 +347,8 @@ Public Class TKioscoxSucursal
             If Query1.Open Then
                 If Query1.RowCount > 0 Then
 
-                    ' Clear is not called first, so this table is added after any table
-                    ' already in _Data, and code reading Tables(0) may see an earlier result.
+                    ' Clear first so this table is Tables(0), not one of an earlier result.
+                    Clear()
                     _Data.Tables.Add(Query1.Data)
 
                     Kiosco_x_Sucursal = True
