@@ -527,7 +527,7 @@ Public Class TServicioExternoComision
     ''' <summary>
     ''' Numbers are per Emp_Id, Servicio_Id and Autorizador_Id, not table-wide: MAX(Comision_Id)
     ''' + 1 within that triple. Existing ids 1, 2 and 5 give 6. No rows yields DBNull and so 1,
-    ''' and a failed query also yields 1. Two inserts for the same triple that both read MAX
+    ''' and a failed query raises its error. Two inserts for the same triple that both read MAX
     ''' before either writes get the same id.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -549,7 +549,7 @@ Public Class TServicioExternoComision
                     Return (.Data.Rows(0)("Maximo") + 1)
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
 
         End With

@@ -313,7 +313,7 @@ Public Class TSubCategoriaArtNivel2
                     Return Sql.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

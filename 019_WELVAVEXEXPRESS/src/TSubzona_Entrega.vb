@@ -202,9 +202,7 @@ Public Class TSubzona_Entrega
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' If the max query cannot open, numbering falls back to 1 instead of raising
-                ' an error.
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

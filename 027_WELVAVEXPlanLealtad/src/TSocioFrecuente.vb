@@ -445,7 +445,8 @@ Namespace WELVAVEX.PlanLealtad
             Dim MQuery As New TQuery(_Transaccion.Conexion)
             MQuery.Selected(New TMax(New TField("A", "Socio_Id"), "Maximo"))
             MQuery.From(New TFrom("Socio_Frecuente", "A", True))
-            If MQuery.Open AndAlso Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
+            If Not MQuery.Open Then Throw New Exception(MQuery.MSG_Error)
+            If Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
             Return 1
         End Function
 #End Region
