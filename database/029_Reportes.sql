@@ -451,7 +451,7 @@ CREATE TABLE SubCategoria4_Articulo (
     SubCategoria2_Id int NULL,
     SubCategoria3_Id int NULL,
     SubCategoria4_Id int NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Usuario_Id int NULL,
     SubCategoria4_Fec_Actualizacion datetime NULL
 )
