@@ -213,8 +213,7 @@ Partial Public Class TSucursal
                 Return qry.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, the same as a company with no branches.
-            Return 1
+            Throw New Exception(qry.MSG_Error)
         End If
     End Function
 

@@ -912,7 +912,7 @@ Public Class TSucursalResolucion
 
     ''' <summary>
     ''' No Try here: an exception propagates to the caller, which in Insert lands in its Catch.
-    ''' A failed Open returns 1, the same as an empty branch.
+    ''' A failed Open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Int64
 
@@ -931,7 +931,7 @@ Public Class TSucursalResolucion
                 Return SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
 
     End Function

@@ -166,7 +166,7 @@ Public Class TTallerAsignacionTecnicoBitacora : Inherits TManagerTable
 
     ''' <summary>
     ''' Returns the highest Asignacion_Id for the four key columns plus one. It returns 1 when no
-    ''' row matches (the MAX is null) and also when the query fails.
+    ''' row matches (the MAX is null); a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Max As New TQuery(_Transaccion.Conexion)
@@ -187,7 +187,7 @@ Public Class TTallerAsignacionTecnicoBitacora : Inherits TManagerTable
                 Return Max.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Max.MSG_Error)
         End If
     End Function
 #End Region

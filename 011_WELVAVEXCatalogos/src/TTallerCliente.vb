@@ -287,7 +287,7 @@ Public Class TTallerCliente
                 Return qValor.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(qValor.MSG_Error)
         End If
     End Function
 

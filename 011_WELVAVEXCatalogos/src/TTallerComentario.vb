@@ -300,9 +300,7 @@ Public Class TTallerComentario
                 Return ssql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' When the query cannot be opened the method still returns 1 and records no error
-            ' message.
-            Return 1
+            Throw New Exception(ssql.MSG_Error)
         End If
     End Function
 End Class

@@ -857,8 +857,7 @@ Public Class TTallerReparacion
     ''' <summary>
     ''' Next id is the current maximum Reparacion_Id for this Emp_Id and Taller_Id plus one, so
     ''' numbering restarts per workshop. Example: if the highest stored id is 41 the new one is 42.
-    ''' With no rows MAX returns DBNull and the result is 1; if the query fails the result is also
-    ''' 1.
+    ''' With no rows MAX returns DBNull and the result is 1; if the query fails its error is raised.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         With New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -870,7 +869,7 @@ Public Class TTallerReparacion
                 If IsDBNull(.Data.Rows(0).Item("Maximo")) Then Return 1
                 Return .Data.Rows(0).Item("Maximo") + 1
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

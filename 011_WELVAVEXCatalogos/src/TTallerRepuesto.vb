@@ -354,8 +354,7 @@ Public Class TTallerRepuesto
                 Return ox.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, which can repeat an existing id.
-            Return 1
+            Throw New Exception(ox.MSG_Error)
         End If
     End Function
 

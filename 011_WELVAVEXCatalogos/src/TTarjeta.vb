@@ -430,8 +430,8 @@ Public Class TTarjeta
     '--------------------------------------------------------------- 
     Protected Overrides Function GetNext_Identity() As Long
         ' The next id is the highest Tarjeta_Id within the same Emp_Id plus one. For example, if a
-        ' company's cards go up to 7, the next id is 8. It is 1 when the company has no cards and
-        ' also when the query fails to open.
+        ' company's cards go up to 7, the next id is 8. It is 1 when the company has no cards; a
+        ' query that fails to open raises its error.
         Dim Sql As New TQuery(_Transaccion.Conexion)
         Sql.Selected(New TMax(New TField("A", "Tarjeta_id"), "Maximo"))
         Sql.From(New TFrom("Tarjeta", "A", True))
@@ -443,7 +443,7 @@ Public Class TTarjeta
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 End Class

@@ -396,7 +396,7 @@ Public Class TTemporada : Inherits TManagerTable
     ''' <summary>
     ''' Ids are numbered per company as the highest Temporada_Id for _Cols.Emp_Id plus one. For
     ''' example, existing ids 1, 2 and 5 give 6. A company with no seasons gets a null MAX and
-    ''' starts at 1, and a query that cannot be opened also returns 1.
+    ''' starts at 1, and a query that cannot be opened raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim lsql As New TQuery(_Transaccion.Conexion)
@@ -410,7 +410,7 @@ Public Class TTemporada : Inherits TManagerTable
                 Return lsql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(lsql.MSG_Error)
         End If
     End Function
 End Class

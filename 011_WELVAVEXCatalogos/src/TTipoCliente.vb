@@ -288,7 +288,7 @@ Public Class TTipoCliente
                 ' is 8, and a company with no rows gets NULL, so 1.
                 Return If(IsDBNull(q.Data.Rows(0).Item("Maximo")), 1, q.Data.Rows(0).Item("Maximo") + 1)
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

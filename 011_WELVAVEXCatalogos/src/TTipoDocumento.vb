@@ -248,8 +248,7 @@ Public Class TTipoDocumento
                 Return 1
             End If
         Else
-            ' A failed query also gives 1, the same as an empty catalog.
-            Return 1
+            Throw New Exception(mySql.MSG_Error)
         End If
     End Function
 End Class

@@ -207,7 +207,7 @@ Public Class TTipoForma_Pago
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 End Class

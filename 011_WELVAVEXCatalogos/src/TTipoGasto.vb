@@ -242,8 +242,7 @@ Public Class TTipoGasto
                 Return _Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query fails, this also returns 1 and does not report an error.
-            Return 1
+            Throw New Exception(_Sql.MSG_Error)
         End If
     End Function
 End Class

@@ -274,7 +274,7 @@ Public Class TTipoKiosco
 
     ''' <summary>
     ''' Returns one more than the largest Kiosco_Tipo_Id found, e.g. 7 gives 8; a null maximum
-    ''' or a failed query gives 1.
+    ''' gives 1, and a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -292,7 +292,7 @@ Public Class TTipoKiosco
                 IdTemp = CLng(Sql.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            IdTemp = 1
+            Throw New Exception(Sql.MSG_Error)
         End If
 
         Return IdTemp

@@ -533,8 +533,8 @@ Public Class TTipoMovimiento : Inherits TManagerTable
 
     ''' <summary>
     ''' Next Tipo_Id within the company is the highest existing value plus one, so 7 gives 8. A
-    ''' company with no types yields a null MAX and starts at 1. If the query itself fails the
-    ''' result is also 1.
+    ''' company with no types yields a null MAX and starts at 1. If the query itself fails its
+    ''' error is raised.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim qDatos As New TQuery(Me._Transaccion.Conexion)
@@ -550,7 +550,7 @@ Public Class TTipoMovimiento : Inherits TManagerTable
                 Return qDatos.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(qDatos.MSG_Error)
         End If
 
     End Function

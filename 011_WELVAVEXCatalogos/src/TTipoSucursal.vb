@@ -262,8 +262,8 @@ Public Class TTipoSucursal
     End Sub
     ''' <summary>
     ''' Numbers run per company. If the highest TipoSucursal_Id for the Emp_Id is 7, the result is
-    ''' 8. If the company has no types, MAX is null and the result is 1. A failed query also gives
-    ''' 1.
+    ''' 8. If the company has no types, MAX is null and the result is 1. A failed query raises its
+    ''' error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Max As New TQuery(_Transaccion.conexion)
@@ -277,7 +277,7 @@ Public Class TTipoSucursal
                 Return Max.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Max.MSG_Error)
         End If
     End Function
 End Class

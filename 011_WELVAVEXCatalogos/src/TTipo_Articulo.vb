@@ -320,8 +320,7 @@ Public Class TTipo_Articulo
                 Return Tabla.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, and the insert then proceeds with that id.
-            Return 1
+            Throw New Exception(Tabla.MSG_Error)
         End If
     End Function
 #End Region

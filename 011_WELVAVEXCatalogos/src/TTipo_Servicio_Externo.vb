@@ -311,7 +311,7 @@ Public Class TTipo_Servicio_Externo
     ''' <summary>
     ''' Returns the highest Tipo_Id within the current Emp_Id plus one, so numbering is per company.
     ''' For example, a company whose highest type is 7 gets 8. MAX over no rows gives NULL, so a
-    ''' company's first type gets 1. A failed query also yields 1.
+    ''' company's first type gets 1. A failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim oSQL As New TQuery(_Transaccion.Conexion)
@@ -327,7 +327,7 @@ Public Class TTipo_Servicio_Externo
                     Return oSQL.Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

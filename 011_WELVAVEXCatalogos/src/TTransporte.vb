@@ -233,8 +233,8 @@ Public Class TTransporte
 
     ''' <summary>
     ''' Next number is the highest Transporte_Id for this company plus one. For example, if the
-    ''' highest is 7 this returns 8. With no carriers it returns 1, and it also returns 1 when the
-    ''' query fails.
+    ''' highest is 7 this returns 8. With no carriers it returns 1, and a failed query raises its
+    ''' error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(Me._Transaccion.Conexion)
@@ -250,7 +250,7 @@ Public Class TTransporte
             End If
             Return (Sql.Data.Rows(0).Item("Maximo") + 1)
         End If
-        Return 1
+        Throw New Exception(Sql.MSG_Error)
     End Function
 
 

@@ -504,7 +504,7 @@ Public Class TUnidad
 
     ''' <summary>
     ''' Ids are numbered per company, not across the whole table. Returns 1 when the company has no
-    ''' units, because MAX gives NULL. It also returns 1 when the query fails to open.
+    ''' units, because MAX gives NULL. A query that fails to open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -522,7 +522,7 @@ Public Class TUnidad
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Query.MSG_Error)
         End If
 
     End Function

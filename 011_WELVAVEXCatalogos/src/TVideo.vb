@@ -339,8 +339,8 @@ Public Class TVideo
     End Sub
     ''' <summary>
     ''' Video ids are numbered per company: the next id is that company's highest Video_Id plus one.
-    ''' For example, a maximum of 7 gives 8. A company with no videos (MAX is NULL) or a failed
-    ''' query gives 1.
+    ''' For example, a maximum of 7 gives 8. A company with no videos (MAX is NULL) gives 1, and a
+    ''' failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Cmd As New TQuery(_Transaccion.Conexion)
@@ -354,6 +354,6 @@ Public Class TVideo
                 Return 1
             End If
         End If
-        Return 1
+        Throw New Exception(Cmd.MSG_Error)
     End Function
 End Class

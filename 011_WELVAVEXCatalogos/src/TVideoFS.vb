@@ -242,7 +242,7 @@ Public Class TVideoFS
 
     ''' <summary>
     ''' Returns the company's highest Consecutivo; for example, rows holding 3 and 7 give 7. With no
-    ''' rows, MAX is NULL and the result is 1, and a failed query also gives 1.
+    ''' rows, MAX is NULL and the result is 1, and a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim lQuery As TQuery = New TQuery(_Transaccion.Conexion)
@@ -254,7 +254,7 @@ Public Class TVideoFS
             If IsDBNull(lQuery.Data.Rows(0).Item("Maximo")) Then Return 1
             Return lQuery.Data.Rows(0).Item("Maximo")
         Else
-            Return 1
+            Throw New Exception(lQuery.MSG_Error)
         End If
     End Function
 

@@ -436,7 +436,7 @@ Public Class TVideoPrograma
 
     ''' <summary>
     ''' Returns MAX(Programa_Id) + 1 within the current Emp_Id. A company with no programs gets
-    ''' 1, since MAX yields NULL. A query that fails to open also yields 1.
+    ''' 1, since MAX yields NULL. A query that fails to open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim str As TQuery = New TQuery(_Transaccion.Conexion)
@@ -450,7 +450,7 @@ Public Class TVideoPrograma
                 Return str.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(str.MSG_Error)
         End If
     End Function
 End Class

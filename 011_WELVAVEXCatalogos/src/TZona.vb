@@ -312,8 +312,7 @@ Public Class TZona
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
