@@ -112,6 +112,7 @@ Public Class TTemporada : Inherits TManagerTable
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Remove")
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Remove = False
         End Try
     End Function

@@ -157,7 +157,10 @@ Public Class TVendedor
 
                     _Transaccion.Commit()
                 Catch ex As Exception
-                    'no hacer un rollback, solo continuar, esto es tolerante a fallas
+                    ' Only the log write is undone; the delete stands, so this goes on.
+                    _Transaccion.RollBack()
+                    Save_Msg(Me, ex.Message, "Remove")
+                    _MsgError = ex.Message
                 End Try
 
                 ' Returns True once the delete succeeded, whether or not the log entry was saved.
