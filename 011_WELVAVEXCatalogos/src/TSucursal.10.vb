@@ -191,12 +191,13 @@ Partial Public Class TSucursal
                 ' A CEDI is itself a branch, so its name comes from Sucursal matched on Cedi_Id.
                 .Where(New TField("B", "Suc_Id"), OperadoresFiltros.opIgual, New TField("A", "Cedi_Id"))
 
-                ' Unlike the listing methods, this neither calls Clear nor resets _Cols. The table
-                ' is added to whatever _Data already holds.
+                ' Unlike the listing methods, this does not reset _Cols. The table replaces
+                ' whatever _Data already holds.
                 If .Open Then
                     ' An empty result returns False with a message. The listing methods instead
                     ' return True and set _Eof.
                     If .RowCount > 0 Then
+                        Clear()
                         _Data.Tables.Add(.Data)
                         Return True
                     Else
