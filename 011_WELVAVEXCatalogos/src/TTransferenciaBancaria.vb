@@ -256,11 +256,10 @@ Public Class TTransferenciaBancaria
             If Param.Banco <> 0 Then
                 SQL.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Igual, New TValue(Param.Banco))
             End If
-            ' Both date bounds are compared as given and are inclusive. If Transferencia_Fecha
-            ' carries a time, rows after midnight on FechaHasta fall outside the range, unlike in
-            ' Lista.
+            ' Both date bounds are inclusive. As in Lista, one day is added to the end so the
+            ' whole last day is included.
             SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MayorIgualQue, New TValue(Param.FechaDesde))
-            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorIgualQue, New TValue(Param.FechaHasta))
+            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorIgualQue, New TValue(Param.FechaHasta.AddDays(1)))
             If SQL.Open Then
                 _Eof = SQL.RowCount <= 0
                 Clear()
