@@ -362,7 +362,8 @@ Public Class TVideoPrograma
 
     ''' <summary>
     ''' Checks the current record against the company's other programs in two steps. Step one
-    ''' finds programs whose date range contains the new start date or the new end date. Step
+    ''' finds programs whose date range contains the new start date or the new end date, or lies
+    ''' inside the new range. Step
     ''' two keeps only those whose hours also overlap. Returns False on the first conflict, or
     ''' when a query fails.
     ''' </summary>
@@ -382,6 +383,8 @@ Public Class TVideoPrograma
                          New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing), True)
                 .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing),
                          New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
+                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing),
+                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
             End With
             If str.Open Then
                 If str.RowCount > 0 Then
