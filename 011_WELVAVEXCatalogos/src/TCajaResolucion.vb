@@ -151,7 +151,7 @@ Public Class TCajaResolucion
     End Function
     ''' <summary>
     ''' Rewrites every editable column of the row found by the four key filters. The key columns are
-    ''' used only to locate the row. Resolucion_Fec_Ingreso is reset to GETDATE() on every call.
+    ''' used only to locate the row. Resolucion_Fec_Ingreso keeps the original entry time.
     ''' </summary>
     Public Overrides Function Modify() As Boolean
         Try
@@ -162,7 +162,6 @@ Public Class TCajaResolucion
                 .SetValue("Serie_Id", New TValue(_Cols.Serie_Id))
                 .SetValue("Resolucion_Id", New TValue(_Cols.Resolucion_Id))
                 .SetValue("Resolucion_Fecha", New TValue(_Cols.Resolucion_Fecha))
-                .SetValue("Resolucion_Fec_Ingreso", New TField("GETDATE()"))
                 .SetValue("Resolucion_Doc_Inicio", New TValue(_Cols.Resolucion_Doc_Inicio))
                 .SetValue("Resolucion_Doc_Final", New TValue(_Cols.Resolucion_Doc_Final))
                 .SetValue("Resolucion_Estado", New TValue(_Cols.Resolucion_Estado))
@@ -959,8 +958,8 @@ Public Class TCajaResolucion
 
     ''' <summary>
     ''' Counts rows for the same register, document type, series and Resolucion_Id whose range
-    ''' contains the new start or the new end. 0 means no endpoint falls inside an existing range,
-    ''' more than 0 means at least one does, and -1 means the query failed. Example: an existing
+    ''' contains the new start or the new end, or lies inside the new range. 0 means no overlap,
+    ''' more than 0 means at least one, and -1 means the query failed. Example: an existing
     ''' range of 1 to 100 and a new range of 50 to 150 give 1, because 50 lies inside 1 to 100.
     ''' </summary>
     Public Function ValidarRangoDocumentosResolucion() As Integer
@@ -970,7 +969,8 @@ Public Class TCajaResolucion
             ' numeric limits are concatenated as text.
             Dim Condicion As String = "'" & Replace(_Cols.Resolucion_Id, "'", "''") & "' and " & _
                                 "(  ( " & _Cols.Resolucion_Doc_Inicio & " >= A.Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Inicio & "  <= Resolucion_Doc_Final ) or " & _
-                                    "(  " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " <= Resolucion_Doc_Final  ) )"
+                                    "(  " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " <= Resolucion_Doc_Final  ) or " & _
+                                    "(  " & _Cols.Resolucion_Doc_Inicio & " <= Resolucion_Doc_Inicio and " & _Cols.Resolucion_Doc_Final & " >= Resolucion_Doc_Final  ) )"
             Dim Consulta As New TQuery(_Transaccion.Conexion)
             With Consulta
                 .Selected(New TCount(New TField("A", "Resolucion_Id"), "Maximo"))
