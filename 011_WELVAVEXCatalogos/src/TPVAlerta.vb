@@ -56,10 +56,11 @@ Public Class TPVAlerta
                 ' read back into Col.Alerta_Id so that articles and branches can then be linked
                 ' to the new alert.
                 object_query.Selected(New WELVAVEX.AccesoDatos.TField("@@IDENTITY"))
-                ' If this read fails, Insert still returns True and Col.Alerta_Id keeps whatever
-                ' value it held before.
+                ' If this read fails, Insert returns False.
                 If object_query.Open() Then
                     _Cols.Alerta_Id = CInt(CType(object_query, WELVAVEX.AccesoDatos.TSql).Data.Rows(0).Item(0))
+                Else
+                    Throw New Exception(CType(object_query, WELVAVEX.AccesoDatos.TSql).MSG_Error)
                 End If
                 Return True
             Else

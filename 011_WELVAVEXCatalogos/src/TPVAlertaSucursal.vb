@@ -43,9 +43,11 @@ Public Class TPVAlertaSucursal
 
       If Exec.Execute Then
         Dim Cons As New TQuery(_Transaccion.Conexion)
-        Cons.Selected(New TField("IDENT_CURRENT('PV_Alerta_Sucursal')"))
+        Cons.Selected(New TField("@@IDENTITY"))
         If Cons.Open Then
           _Cols.Id = Cons.Data.Rows(0).Item(0)
+        Else
+          Throw New Exception(Cons.MSG_Error)
         End If
         Return True
       Else

@@ -46,6 +46,8 @@ Public Class TPromoPatrocinadorCuponTipoClienteComercial
                 _Qid.Selected(New TField("@@IDENTITY"))
                 If _Qid.Open Then
                     _Cols.Id = _Qid.Data.Rows(0).Item(0)
+                Else
+                    Throw New Exception(_Qid.MSG_Error)
                 End If
                 Return True
             Else

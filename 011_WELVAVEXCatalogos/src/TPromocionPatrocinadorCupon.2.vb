@@ -34,11 +34,12 @@ Public Class TPromocionPatrocinadorCuponArticuloCanje
             If Query.Execute Then
                 Dim Query2 As New TQuery(_Transaccion.Conexion)
                 ' Reads back the identity this connection generated so the caller
-                ' gets the new row's Id. If this read fails, Insert still returns True and
-                ' Col.Id keeps its previous value.
+                ' gets the new row's Id. If this read fails, Insert returns False.
                 Query2.Selected(New TField("@@IDENTITY"))
                 If Query2.Open Then
                     _Cols.Id = Query2.Data.Rows(0)(0)
+                Else
+                    Throw New Exception(Query2.MSG_Error)
                 End If
                 Return True
             Else
@@ -208,6 +209,8 @@ Public Class TPromocionPatrocinadorCuponMarcaComercial
                 Query2.Selected(New TField("@@IDENTITY"))
                 If Query2.Open Then
                     _Cols.Id = Query2.Data.Rows(0)(0)
+                Else
+                    Throw New Exception(Query2.MSG_Error)
                 End If
                 Return True
             Else

@@ -80,10 +80,11 @@ Public Class TPromocionPatrocinadorCupon
                 ' run after Execute, on the same connection.
                 Dim selectCmd As New TQuery(_Transaccion.Conexion()) 'Toma el ID 
                 selectCmd.Selected(New TField("@@IDENTITY"))
-                ' If this read fails, Insert still returns True and Col.Promocion_Id keeps
-                ' whatever value it had before.
+                ' If this read fails, Insert returns False.
                 If selectCmd.Open Then
                     _Cols.Promocion_Id = CInt(selectCmd.Data.Rows(0)(0))
+                Else
+                    Throw New Exception(selectCmd.MSG_Error)
                 End If
 
                 Return True

@@ -38,10 +38,11 @@ Public Class TPromocionPatrocinadorCuponArticulo
                     Dim qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
                     ' @@IDENTITY reports the last identity value this connection generated.
                     qry.Selected(New WELVAVEX.AccesoDatos.TField("@@IDENTITY"))
-                    ' If this read fails, Insert still returns True and Col.Id keeps whatever
-                    ' value it had before.
+                    ' If this read fails, Insert returns False.
                     If qry.Open Then
                         _Cols.Id = CInt(qry.Data.Rows(0).Item(0))
+                    Else
+                        Throw New Exception(qry.MSG_Error)
                     End If
                     Return True
                 Else
