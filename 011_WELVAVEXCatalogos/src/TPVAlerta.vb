@@ -139,12 +139,9 @@ Public Class TPVAlerta
                 Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
             End If
             _Bitacora.Add("PV_Alerta", CType(sql, WELVAVEX.AccesoDatos.TSql).SQL, _Cols.Emp_Id, 0, 0, 0, "")
-            _Transaccion.Commit()
 
-            ' The entries collected by _Bitacora.Add are written in a second transaction, only
-            ' after the deletes commit. If Guardar fails, the alert is already gone and the method
-            ' returns False.
-            _Transaccion.BeginTransaction()
+            ' The deletes and the entries collected by _Bitacora.Add are committed together. If
+            ' Guardar fails, the rollback also undoes the deletes.
             If Not _Bitacora.Guardar Then
                 Throw New Exception(_Bitacora.MSG_Error)
             End If
@@ -455,11 +452,9 @@ Public Class TPVAlerta
             Else
                 Throw New Exception(_MsgError)
             End If
+            ' The audit entries are saved before the commit, so a failed save undoes the changes.
+            If Not _Bitacora.Guardar Then Throw New Exception(_Bitacora.MSG_Error)
             _Transaccion.Commit()
-
-            ' The audit entries are written after the commit, so the transaction above does not
-            ' cover them.
-            _Bitacora.Guardar()
             Return True
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
@@ -547,9 +542,8 @@ Public Class TPVAlerta
             If Not Modificar_Detalle_PV_Alerta(fecha_act) Then
                 Throw New Exception(CType(sql, WELVAVEX.AccesoDatos.TSql).MSG_Error)
             End If
+            If Not _Bitacora.Guardar Then Throw New Exception(_Bitacora.MSG_Error)
             _Transaccion.Commit()
-
-            _Bitacora.Guardar()
             Return True
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)

@@ -169,14 +169,8 @@ Public Class TPromocionGeneral
 
             _Bitacora.Add("Promocion_Diaria", lQuery.SQL, _Cols.Emp_Id, 0, 0, 0, "")
 
-            ' The deletes are committed before the audit log is saved, so a failed delete
-            ' never leaves a log entry. If saving the log fails, the catch rolls back only
-            ' this second transaction; the deletes stay committed and Remove returns False.
-            _Transaccion.Commit()
-
-            'Guarda la bitacora si se realizo correctamente la transaccion
-            _Transaccion.BeginTransaction()
-
+            ' The audit log is saved before the deletes are committed, so a failed delete never
+            ' leaves a log entry, and if saving the log fails the catch rolls back the deletes.
             If Not _Bitacora.Guardar Then
                 Throw New Exception(_Bitacora.MSG_Error)
             End If

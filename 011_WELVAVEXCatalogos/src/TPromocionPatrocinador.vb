@@ -168,14 +168,8 @@ Public Class TPromocionPatrocinador
                 Throw New Exception(MyDelete.MSG_Error)
             End If
 
-            ' Once this commit runs, the deletions stand. The later RollBack in the Catch only
-            ' reaches the log transaction opened below, so a failed log write returns False
-            ' although the rows are already gone.
-            _Transaccion.Commit()
-
-            ' The log is written in a second transaction, separate from the data changes.
-            ' _Bitacora collects one entry per successful delete.
-            _Transaccion.BeginTransaction()
+            ' The log is saved before the deletions are committed, so a failed log write rolls
+            ' them back. _Bitacora collects one entry per successful delete.
             If Not _Bitacora.Guardar Then
                 Throw New Exception(_Bitacora.MSG_Error)
             End If
@@ -494,11 +488,8 @@ Public Class TPromocionPatrocinador
                 Throw New Exception(_MsgError)
             End If
 
-            _Transaccion.Commit()
-
-            ' As in Remove, the article delete and date updates are committed before the log is
-            ' saved. A log failure then returns False with the data changes already kept.
-            _Transaccion.BeginTransaction()
+            ' As in Remove, the log is saved before the article delete and date updates are
+            ' committed, so a log failure rolls them back.
             If Not _Bitacora.Guardar Then
                 Throw New Exception(_Bitacora.MSG_Error)
             End If

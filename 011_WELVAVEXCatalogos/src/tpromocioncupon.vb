@@ -328,13 +328,9 @@ Public Class TPromocionCupon
             If Not _Delete.Execute Then
                 Throw New Exception(_Delete.MSG_Error)
             End If
-            ' Deletions and the log are committed in two separate transactions. If saving the log
-            ' fails, the deleted promotion stays deleted and the RollBack in the catch undoes only
-            ' the second transaction.
-            _Transaccion.Commit()
-
+            ' The log is saved before the deletions are committed. If saving the log fails, the
+            ' RollBack in the catch undoes the deletions.
             'Guardar Bitacora
-            _Transaccion.BeginTransaction()
             If Not _Bitacora.Guardar Then Throw New Exception(_Bitacora.MSG_Error)
             _Transaccion.Commit()
             Return True
