@@ -1004,9 +1004,8 @@ Public Class TPromocionCupon
                 If _Activo Then
                     'si activo verificar si ya esta en tabla, si no, insertar
                     If Not Me.EstaPromocionAsociadoSucursal(_Cols.Emp_Id, _Suc_Id, _Cols.Promocion_Cupon_Id) Then
-                        ' InsertarPromocionXSucursal and BorrarPromocionXSucursal catch their own
-                        ' errors and only set _MsgError. The loop goes on, and this function still
-                        ' returns True.
+                        ' InsertarPromocionXSucursal and BorrarPromocionXSucursal set _MsgError and
+                        ' raise their errors, so the loop stops and this function returns False.
                         Me.InsertarPromocionXSucursal(_Cols.Emp_Id, _Suc_Id, _Cols.Promocion_Cupon_Id)
                     End If
                 Else
@@ -1090,9 +1089,12 @@ Public Class TPromocionCupon
             qry.Into("Promocion_Cupon_Id", New TValue(pPromId))
             qry.Into("Suc_Id", New TValue(pSucId))
             qry.Into("Promocion_Fec_Actualizacion", New TValue(Now))
-            qry.Execute()
+            If Not qry.Execute() Then
+                Throw New Exception(qry.MSG_Error)
+            End If
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -1105,9 +1107,12 @@ Public Class TPromocionCupon
             qry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpId))
             qry.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(pPromId))
             qry.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucId))
-            qry.Execute()
+            If Not qry.Execute() Then
+                Throw New Exception(qry.MSG_Error)
+            End If
         Catch ex As Exception
             _MsgError = ex.Message
+            Throw
         End Try
     End Sub
 #End Region
