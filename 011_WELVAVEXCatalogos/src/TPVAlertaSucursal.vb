@@ -150,7 +150,7 @@ Public Class TPVAlertaSucursal
   End Function
 
   ''' <summary>
-  ''' True only when at least one row links this alert and branch. Any failure reads as False.
+  ''' True only when at least one row links this alert and branch. A failure is raised to the caller.
   ''' </summary>
   Private Function ListDetalle_Sucursal(ByVal pAlerta_Id As Long, ByVal pSuc_Id As Long) As Boolean
     Try
@@ -171,9 +171,11 @@ Public Class TPVAlertaSucursal
         Else
           Return False
         End If
+      Else
+        Throw New Exception(cons.MSG_Error)
       End If
     Catch ex As Exception
-      Return False
+      Throw
     End Try
   End Function
 

@@ -453,9 +453,8 @@ Public Class TPromocionGeneral
     End Function
 
     ''' <summary>
-    ''' Returns True only when a link row exists for this promotion, branch and company. If the
-    ''' query does not open, the function ends without a Return and yields the Boolean default,
-    ''' False. An exception also gives False.
+    ''' Returns True only when a link row exists for this promotion, branch and company. A query
+    ''' that does not open, or an exception, is raised to the caller.
     ''' </summary>
     Private Function ListDetalle_Sucursal(pPromocion_Id As Long, pSuc_Id As Long, pEmp_Id As Long) As Boolean
         'Lista que tan o no hay un dato
@@ -478,9 +477,11 @@ Public Class TPromocionGeneral
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(lQuery.MSG_Error)
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
@@ -671,8 +672,8 @@ Public Class TPromocionGeneral
     End Function
 
     ''' <summary>
-    ''' Returns False when no link exists, when the query does not open, or on an exception. In
-    ''' every one of these cases Guardar_Sucursal_Promocion goes on to insert.
+    ''' Returns False when no link exists, and Guardar_Sucursal_Promocion then inserts. A query
+    ''' that does not open, or an exception, is raised to the caller.
     ''' </summary>
     Private Function EstaPromocionAsociadoSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer) As Boolean
 
@@ -695,11 +696,13 @@ Public Class TPromocionGeneral
                     Return False
                 End If
 
+            Else
+                Throw New Exception(lQuery.MSG_Error)
             End If
 
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function

@@ -724,8 +724,7 @@ Public Class TPromocionPatrocinador
     End Function
 
     ''' <summary>
-    ''' When the query does not open, control falls past the If and the function returns the default
-    ''' value False.
+    ''' When the query does not open, the error is raised to the caller.
     ''' </summary>
     Private Function EstaPromocionAsociadoSucursal(pEmpId As Integer, pSucId As Integer, pPromId As Integer) As Boolean
         Try
@@ -743,10 +742,12 @@ Public Class TPromocionPatrocinador
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(MyQuery.MSG_Error)
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 

@@ -1056,7 +1056,7 @@ Public Class TPromocionCupon
         End Try
     End Function
     ''' <summary>
-    ''' True only when the branch is already linked to the promotion. Exceptions also give False.
+    ''' True only when the branch is already linked to the promotion. Failures are raised to the caller.
     ''' </summary>
     Private Function EstaPromocionAsociadoSucursal(ByVal pEmpId As Integer, ByVal pSucId As Integer, ByVal pPromId As Integer) As Boolean
         Try
@@ -1067,18 +1067,19 @@ Public Class TPromocionCupon
             qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucId))
             qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(pPromId))
 
-            ' When Open fails, no Return is reached inside the Try and the function yields the
-            ' Boolean default False. The caller then treats the branch as unlinked and tries an
-            ' insert.
+            ' When Open fails, the error is raised, so the caller does not take the branch as
+            ' unlinked.
             If qry.Open Then
                 If qry.RowCount > 0 Then
                     Return True
                 Else
                     Return False
                 End If
+            Else
+                Throw New Exception(qry.MSG_Error)
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     Private Sub InsertarPromocionXSucursal(ByVal pEmpId As Integer, ByVal pSucId As Integer, ByVal pPromId As Integer)
