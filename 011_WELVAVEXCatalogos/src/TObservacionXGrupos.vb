@@ -210,8 +210,8 @@ Public Class TObservacionXGrupos
     End Function
 
     ''' <summary>
-    ''' Returns False both when the link is missing and when the query fails. In Modify either case
-    ''' leads to the insert path.
+    ''' Returns False when the link is missing, which in Modify leads to the insert path. A failed
+    ''' query is raised to the caller.
     ''' </summary>
     Private Function Existe_Observacion_x_Grupo() As Boolean
         Try
@@ -229,11 +229,11 @@ Public Class TObservacionXGrupos
                 End If
             Else
                 Save_Msg(Me, LSelect.MSG_Error, "Existe_Observacion_x_Grupo")
-                Return False
+                Throw New Exception(LSelect.MSG_Error)
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
-            Return False
+            Throw
         End Try
     End Function
     ''' <summary>

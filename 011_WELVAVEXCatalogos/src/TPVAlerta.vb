@@ -442,7 +442,7 @@ Public Class TPVAlerta
                 For Each Dr In pData.Tables(0).Rows
                     articulo_id = Dr.Item("Id")
                     ' Articles that are already linked are skipped, so sending one again raises no
-                    ' error. A failed lookup counts as not linked, and the insert is tried.
+                    ' error. A failed lookup stops the loop and rolls back.
                     If Not EstaArticuloAsociadoAlerta(articulo_id) Then
                         If Not AsociarArticuloAlerta(articulo_id, FechaAct) Then
                             Throw New Exception(_MsgError)
@@ -909,7 +909,7 @@ Public Class TPVAlerta
         oselect.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pArticuloId))
         oselect.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Alerta_Id))
 
-        ' When the query fails, the error is saved and False is returned, so callers treat the
+        ' When the query fails, the error is saved and raised, so callers do not treat the
         ' article as not linked.
         If oselect.Open Then
             If oselect.RowCount > 0 Then
@@ -919,7 +919,7 @@ Public Class TPVAlerta
             End If
         Else
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, CType(oselect, WELVAVEX.AccesoDatos.TSql).MSG_Error, "EstaArticuloAsociadoAlerta")
-            Return False
+            Throw New Exception(CType(oselect, WELVAVEX.AccesoDatos.TSql).MSG_Error)
         End If
     End Function
 

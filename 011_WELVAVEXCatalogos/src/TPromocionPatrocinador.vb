@@ -939,7 +939,7 @@ Public Class TPromocionPatrocinador
     End Function
 
     ''' <summary>
-    ''' A failed query is logged and returns False. The caller then tries the insert anyway.
+    ''' A failed query is logged and raised, so the caller does not try the insert.
     ''' </summary>
     Private Function EstaArticuloAsociadoPromocion(pArticuloId As String) As Boolean
         Dim MyQuery As New TQuery(_Transaccion.Conexion)
@@ -958,7 +958,7 @@ Public Class TPromocionPatrocinador
             End If
         Else
             Save_Msg(Me, MyQuery.MSG_Error, "EstaArticuloAsociadoPromocion")
-            Return False
+            Throw New Exception(MyQuery.MSG_Error)
         End If
     End Function
 
