@@ -263,7 +263,7 @@ Public Class TNivel4
     ''' <summary>
     ''' Next free Nivel4_id within one Emp_id/Nivel1/Nivel2/Nivel3 branch, so ids restart at 1 under
     ''' every parent. For example, existing ids 1, 2 and 5 in a branch give 6. An empty branch,
-    ''' where MAX is null, or a failed query gives 1.
+    ''' where MAX is null, gives 1. A failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(_Transaccion.Conexion)
@@ -280,7 +280,7 @@ Public Class TNivel4
                 Return Sql.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
     ''' <summary>

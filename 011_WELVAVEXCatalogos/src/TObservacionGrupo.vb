@@ -251,8 +251,8 @@ Public Class TObservacionGrupo
     End Sub
 
     ''' <summary>
-    ''' Gives MAX(GrupoObs_Id) + 1 within the current company. A company with no groups starts at 1,
-    ''' and so does a failed query.
+    ''' Gives MAX(GrupoObs_Id) + 1 within the current company. A company with no groups starts at 1;
+    ''' a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _SQL As New TQuery(_Transaccion.Conexion)
@@ -266,7 +266,7 @@ Public Class TObservacionGrupo
                 Return _SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_SQL.MSG_Error)
         End If
     End Function
 

@@ -955,7 +955,7 @@ Public Class TPromocionGeneral
     ''' <summary>
     ''' Ids are numbered per company as the highest Promocion_Id + 1. Example: a company with
     ''' ids 1, 2 and 7 gets 8. A company with no promotions gets a NULL MAX and therefore 1. A
-    ''' query that fails to open also returns 1.
+    ''' query that fails to open throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim lQuery As New TQuery(_Transaccion.Conexion)
@@ -972,7 +972,7 @@ Public Class TPromocionGeneral
                 Return lQuery.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(lQuery.MSG_Error)
 
         End If
 

@@ -889,8 +889,8 @@ Public Class TPromocionPatrocinador
 
     ''' <summary>
     ''' The next Id is counted per company: the MAX(Promocion_Id) for _Cols.Emp_Id plus one. For
-    ''' example, existing Ids 3 and 7 give 8. No rows for the company (a NULL max), or a failed
-    ''' query, gives 1.
+    ''' example, existing Ids 3 and 7 give 8. No rows for the company (a NULL max) gives 1; a
+    ''' failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim MyQuery As New TQuery(_Transaccion.Conexion)
@@ -906,7 +906,7 @@ Public Class TPromocionPatrocinador
                 Return MyQuery.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(MyQuery.MSG_Error)
         End If
     End Function
 

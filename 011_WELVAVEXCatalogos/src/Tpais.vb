@@ -267,8 +267,8 @@ Public Class TPais
 
     ''' <summary>
     ''' Gives the next country number for _Cols.Emp_Id as MAX(Pais_Id) + 1. For example, if the
-    ''' highest number is 7, this returns 8. A company with no countries gets 1, and so does a
-    ''' failed query.
+    ''' highest number is 7, this returns 8. A company with no countries gets 1; a failed query
+    ''' throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -286,7 +286,7 @@ Public Class TPais
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(Sql.MSG_Error)
     End Function
 
 End Class

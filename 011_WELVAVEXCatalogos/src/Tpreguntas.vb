@@ -623,8 +623,8 @@ Public Class TPreguntas
     ''' <summary>
     ''' The next id is the highest Pregunta_id of this company plus one, so ids repeat across
     ''' companies and a question is identified only by Emp_id together with Pregunta_id. For
-    ''' example, with a maximum of 7 the new question gets 8. With no questions yet, or if the query
-    ''' cannot be opened, it returns 1.
+    ''' example, with a maximum of 7 the new question gets 8. With no questions yet it returns 1; if
+    ''' the query cannot be opened, it throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         '/ Clase que se utiliza para saber cual es el siguiente id correlativo debe de tomar el sistema al momento de guardar un registro
@@ -644,7 +644,7 @@ Public Class TPreguntas
                 Return CType(Consult.Data.Rows(0)("Maximo") + 1, Long)
             End If
         Else
-            Return 1
+            Throw New Exception(Consult.MSG_Error)
         End If
 
     End Function

@@ -908,8 +908,7 @@ Public Class TPromocionCupon
                 Return qry.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query fails, 1 is returned as well.
-            Return 1
+            Throw New Exception(qry.MSG_Error)
         End If
     End Function
 #End Region

@@ -178,7 +178,8 @@ Namespace WELVAVEX.PlanLealtad
             MQuery.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             MQuery.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
             MQuery.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
-            If MQuery.Open AndAlso Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
+            If Not MQuery.Open Then Throw New Exception(MQuery.MSG_Error)
+            If Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
             Return 1
         End Function
     End Class

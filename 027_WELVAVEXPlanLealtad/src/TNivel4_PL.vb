@@ -328,8 +328,7 @@ Public Class TNivel4_PL
                 Return consulta.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' If the query fails to open, the id still falls back to 1.
-            Return 1
+            Throw New Exception(consulta.MSG_Error)
         End If
     End Function
 
