@@ -296,8 +296,8 @@ Public Class TOperacionSucursal
 
     ''' <summary>
     ''' The next id is MAX(Operacion_ID) + 1, counted separately per Emp_id and Suc_id. For example,
-    ''' a branch whose highest id is 7 gets 8. It returns 1 when the branch has no sessions and also
-    ''' when the query fails to open.
+    ''' a branch whose highest id is 7 gets 8. It returns 1 when the branch has no sessions, and
+    ''' throws with the query's error when the query fails to open.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim pQry As New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -316,7 +316,7 @@ Public Class TOperacionSucursal
                 Return pQry.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(pQry.MSG_Error)
         End If
     End Function
 

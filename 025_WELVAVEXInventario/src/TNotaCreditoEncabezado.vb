@@ -1017,7 +1017,7 @@ Public Class TNotaCreditoEncabezado
     ''' <summary>
     ''' The next Nota_Id for a company is its current maximum plus 1, so a maximum of 41 gives 42. A
     ''' company with no notes gets NULL from MAX and therefore 1, and a query that fails to open
-    ''' also yields 1.
+    ''' throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim dbCmd As New TQuery(_Transaccion.Conexion)
@@ -1036,7 +1036,7 @@ Public Class TNotaCreditoEncabezado
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
 
         End With

@@ -643,8 +643,7 @@ Public Class TPedidoEspecial
                 Return sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            Throw New Exception(sql.MSG_Error)
         End If
 
     End Function
