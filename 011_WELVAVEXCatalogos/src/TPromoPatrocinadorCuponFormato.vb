@@ -45,10 +45,10 @@ Public Class TPromoPatrocinadorCuponFormato
                 Dim _Qid As New TQuery(_Transaccion.Conexion)
                 ' @@IDENTITY gives the last identity value this connection generated.
                 _Qid.Selected(New TField("@@IDENTITY"))
-                ' If this read fails, Insert still returns True and _Cols.Id keeps its previous
-                ' value.
                 If _Qid.Open Then
                     _Cols.Id = _Qid.Data.Rows(0).Item(0)
+                Else
+                    Throw New Exception(_Qid.MSG_Error)
                 End If
                 Return True
             Else
