@@ -120,7 +120,7 @@ CREATE TABLE Monedero_Tarjetas_Mov (
     Mov_Acumula float NULL,
     Mov_Cancela float NULL,
     Mov_Final float NULL,
-    Mov_Origen varchar(2) NULL,
+    Mov_Origen varchar(3) NULL,
     Usuario_Id int NULL,
     Factura_Fecha datetime NULL,
     TipoDoc_Id int NULL
