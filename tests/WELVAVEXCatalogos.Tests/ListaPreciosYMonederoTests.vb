@@ -1,0 +1,118 @@
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.Catalogos
+Imports Xunit
+
+Public Class ListaPreciosYMonederoTests
+
+    <Fact>
+    Public Sub ListaPrecios_ClientesYaActivosEnLaMismaLista_SeConservan()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From PV_Lista_Precios_Clientes Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into PV_Lista_Precios_Clientes (Emp_Id, ListaP_Id, Cliente_Id, Cliente_Estado) Values (@p0, 1, 501, 'A')", vEmpresa)
+        Dim vClientes As New DataSet
+        vClientes.Tables.Add().Columns.Add("Id", GetType(Integer))
+        vClientes.Tables(0).Rows.Add(501)
+        vClientes.Tables(0).Rows.Add(502)
+        Dim vLista As New TListaPrecios(Conexion())
+        vLista.Col.Emp_Id = vEmpresa
+        vLista.Col.ListaP_Id = 1
+        ' As the facade does: a fresh instance, and an empty message is success.
+        vLista.Agregar_Clientes(vClientes)
+        Assert.Equal("", vLista.MSG_Error)
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From PV_Lista_Precios_Clientes Where Emp_Id = @p0 And ListaP_Id = 1 And Cliente_Estado = 'A'", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub ListaPrecios_AsistenteConTodosLosArticulos_ReactivaSoloLosDeLaCategoria()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Delete From PV_Lista_Precios_Detalle Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Categoria_Articulo (Emp_Id, Categoria_Id) Values (@p0, 1)", vEmpresa)
+        For Each vSub In {1, 2}
+            Escalar("Insert Into SubCategoria_Articulo (Emp_Id, Categoria_Id, SubCategoria_Id, Consecutivo) Values (@p0, 1, @p1, @p2)", vEmpresa, vSub, vEmpresa * 10 + vSub)
+            Escalar("Insert Into Articulo (Emp_Id, Articulo_Id, Categoria_Id, SubCategoria_Id) Values (@p0, @p1, 1, @p2)", vEmpresa, vSub & vCodigo, vSub)
+            Escalar("Insert Into PV_Lista_Precios_Detalle (Emp_Id, ListaP_Id, Articulo_Id, Detalle_Estado) Values (@p0, 1, @p1, 'I')", vEmpresa, vSub & vCodigo)
+        Next
+        Dim vLista As New TListaPrecios(Conexion())
+        vLista.Col.Emp_Id = vEmpresa
+        vLista.Col.ListaP_Id = 1
+        Dim vFiltro As New ParamFilter With {.Empresa = vEmpresa, .Id = 1, .Articulos = "Todos", .Casas = "Todas",
+            .Categorias = CStr(vEmpresa * 10 + 1), .Proveedores = "Todos"}
+        Assert.True(vLista.Ejecutar_Articulos_Wizard(vFiltro), vLista.MSG_Error)
+        Dim vSql = "Select Detalle_Estado From PV_Lista_Precios_Detalle Where Emp_Id = @p0 And ListaP_Id = 1 And Articulo_Id = @p1"
+        Assert.Equal("A", CStr(Escalar(vSql, vEmpresa, "1" & vCodigo)))
+        Assert.Equal("I", CStr(Escalar(vSql, vEmpresa, "2" & vCodigo)))
+    End Sub
+
+    <Fact>
+    Public Sub MonederoPlan_ReemplazarCategorias_NoDuplicaLasAnteriores()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Monedero_Plan_Categorias Where Emp_Id = @p0", vEmpresa)
+        Dim vCategorias As New List(Of TRegMonederoPlanCategoria)
+        For Each vId In {1, 2}
+            vCategorias.Add(New TRegMonederoPlanCategoria With {.Categoria_Id = vId, .Porcentaje = 5})
+        Next
+        For i = 1 To 2
+            Dim vPlan As New TMonederoPlanCategoria(Conexion())
+            vPlan.Col.Empresa_Id = vEmpresa
+            vPlan.Col.Monedero_Id = 7
+            Assert.True(vPlan.InsertarCategoriasMonedero(vCategorias), vPlan.MSG_Error)
+        Next
+        Assert.Equal(2, CInt(Escalar("Select Count(*) From Monedero_Plan_Categorias Where Emp_Id = @p0 And Monedero_Id = 7", vEmpresa)))
+    End Sub
+
+    <Fact>
+    Public Sub MonedaCambio_CargadaPorFecha_ModificaEsaTasa()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Moneda_Cambio Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Moneda_Cambio (Emp_Id, Moneda_Id, Fecha_Id, Cambio_Monto) Values (@p0, 2, @p1, 500)", vEmpresa, #1/1/2026#)
+        Escalar("Insert Into Moneda_Cambio (Emp_Id, Moneda_Id, Fecha_Id, Cambio_Monto) Values (@p0, 2, @p1, 520)", vEmpresa, #3/1/2026#)
+        Dim vCambio As New TMonedaCambio(Conexion())
+        vCambio.Col.Emp_Id = vEmpresa
+        vCambio.Col.Moneda_Id = 2
+        vCambio.Col.Fecha_Id = #4/1/2026#
+        Assert.True(vCambio.ListKey(), vCambio.MSG_Error)
+        vCambio.Col.Monto = 530
+        Assert.True(vCambio.Modify(), vCambio.MSG_Error)
+        Assert.Equal(530.0, CDbl(Escalar("Select Cambio_Monto From Moneda_Cambio Where Emp_Id = @p0 And Fecha_Id = @p1", vEmpresa, #3/1/2026#)))
+    End Sub
+
+    <Fact>
+    Public Sub Moneda_SinCodigoDeInterfaz_SeCarga()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Moneda Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Moneda (Emp_Id, Moneda_Id, Moneda_Nombre, Moneda_Local, Moneda_Activa) Values (@p0, 2, 'Dolar', 0, 1)", vEmpresa)
+        Dim vMoneda As New TMoneda(Conexion())
+        vMoneda.Col.Emp_Id = vEmpresa
+        vMoneda.Col.Moneda_Id = 2
+        Assert.True(vMoneda.ListKey(), vMoneda.MSG_Error)
+        Assert.Equal("Dolar", vMoneda.Col.Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub NaucaPorPais_ListKey_CargaLaTarifa()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Pais Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Nauca_x_Pais Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Pais (Emp_Id, Pais_Id, Pais_Nombre) Values (@p0, 506, 'Costa Rica')", vEmpresa)
+        Escalar("Insert Into Nauca_x_Pais (Emp_Id, Nauca_Id, Pais_Id, Nauca_DAI) Values (@p0, '0101', '506', 14)", vEmpresa)
+        Dim vNauca As New TNauca_x_Pais(Conexion())
+        vNauca.Col.Emp_Id = vEmpresa
+        vNauca.Col.Nauca_Id = "0101"
+        vNauca.Col.Pais_Id = "506"
+        Assert.True(vNauca.ListKey(), vNauca.MSG_Error)
+        Assert.Equal(14.0, CDbl(vNauca.Col.DAI))
+    End Sub
+
+    <Fact>
+    Public Sub MotivoReclamo_ListaTodos_ConMotivoNuncaModificado()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Motivo_Reclamo Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Motivo_Reclamo (Emp_Id, Motivo_Id, Motivo_Descripcion, Motivo_AplicaEn, Motivo_Activo, Motivo_Fecha_Creacion, Motivo_Usuario_Creacion) " &
+                "Values (@p0, 1, 'Vencido', '1', 1, @p1, 1)", vEmpresa, Today)
+        Dim vMotivo As New TMotivoReclamo(Conexion())
+        Dim vLista = vMotivo.Lista_Todos(New ParamFilter With {.Empresa = vEmpresa})
+        Assert.True(vLista IsNot Nothing, vMotivo.MSG_Error)
+        Assert.Equal("Vencido", vLista.Single().Descripcion)
+    End Sub
+End Class
