@@ -206,7 +206,7 @@ Public Class TMonederoTarjetaActiva
 
     ''' <summary>
     ''' Identifiers are numbered per company as MAX(MonederoAct_Id) + 1, e.g. a maximum of 7 gives
-    ''' 8. No rows (MAX is null) or a failed query gives 1.
+    ''' 8. No rows (MAX is null) gives 1; a failed query throws.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim x As New TQuery(_Transaccion.Conexion)
@@ -220,7 +220,7 @@ Public Class TMonederoTarjetaActiva
                 Return x.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(x.MSG_Error)
         End If
     End Function
     ''' <summary>

@@ -272,8 +272,8 @@ Public Class TMotivoSalidaReserva
                 Return QSel.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1 instead of raising an error.
-            Return 1
+            ' A failed query raises an error carrying the query message.
+            Throw New Exception(QSel.MSG_Error)
         End If
     End Function
 

@@ -230,7 +230,8 @@ Namespace WELVAVEX.PlanLealtad
             MQuery.Selected(New TMax(New TField("A", "Monedero_Id"), "Maximo"))
             MQuery.From(New TFrom("Monedero_Plan", "A", True))
             MQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            If MQuery.Open AndAlso Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
+            If Not MQuery.Open Then Throw New Exception(MQuery.MSG_Error)
+            If Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
             Return 1
         End Function
     End Class

@@ -382,7 +382,8 @@ Namespace WELVAVEX.PlanLealtad
             Dim MQuery As New TQuery(_Transaccion.Conexion)
             MQuery.Selected(New TMax(New TField("A", "Consecutivo"), "Maximo"))
             MQuery.From(New TFrom("Monedero_Tarjetas_Mov", "A", True))
-            If MQuery.Open AndAlso Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
+            If Not MQuery.Open Then Throw New Exception(MQuery.MSG_Error)
+            If Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
             Return 1
         End Function
     End Class

@@ -155,7 +155,8 @@ Namespace WELVAVEX.PlanLealtad
             MQuery.Selected(New TMax(New TField("A", "Nivel1_id"), "Maximo"))
             MQuery.From(New TFrom("Nivel1", "A", True))
             MQuery.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            If MQuery.Open AndAlso Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
+            If Not MQuery.Open Then Throw New Exception(MQuery.MSG_Error)
+            If Not IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then Return MQuery.Data.Rows(0)("Maximo") + 1
             Return 1
         End Function
     End Class

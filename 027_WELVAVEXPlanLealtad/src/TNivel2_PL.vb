@@ -401,8 +401,8 @@ Namespace WELVAVEX.PlanLealtad
                 End If
 
             End If
-            ' If the query cannot be opened, 1 is returned as well.
-            Return 1
+            ' A failed query raises an error carrying the query message.
+            Throw New Exception(MQuery.MSG_Error)
 
         End Function
 
