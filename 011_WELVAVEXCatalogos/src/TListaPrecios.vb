@@ -292,8 +292,7 @@ Public Class TListaPrecios
             ' Precio is tax-inclusive. All rows are written in one transaction, and any failed
             ' insert or update rolls back the whole batch.
             For Each row As DataRow In _Data.Tables(0).Rows
-                ' YaFueAgregado returns False when its query fails, so an item whose check fails
-                ' is sent to the insert branch.
+                ' A failed check in YaFueAgregado throws, so the batch is rolled back.
                 If Not YaFueAgregado(_Cols.Emp_Id, _Cols.ListaP_Id, row("Id")) Then
                     ' The same TInsert is reused for every row, so Clear must run before the
                     ' columns are set again.
@@ -1203,7 +1202,7 @@ Public Class TListaPrecios
 
     ''' <summary>
     ''' True only when a detail row exists for the item in this list, whatever its Detalle_Estado.
-    ''' Errors return False.
+    ''' A failed query throws.
     ''' </summary>
     Private Function YaFueAgregado(ByVal pEmpId As Integer, ByVal pListaId As Integer, ByVal pArticuloId As String) As Boolean
         Try
@@ -1217,9 +1216,9 @@ Public Class TListaPrecios
             If Query.Open Then
                 Return If(Query.RowCount > 0, True, False)
             End If
-            Return False
+            Throw New Exception(Query.MSG_Error)
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 #End Region

@@ -588,8 +588,7 @@ Public Class TMonederoPlan
             _Update = New TUpdate(_Transaccion.Conexion)
 
             For Each _Fila As DataRow In _Data.Tables(0).Rows
-                ' A failed existence check also returns False, which sends the row to the insert
-                ' branch.
+                ' A failed existence check throws, so the whole save is rolled back.
                 If YaFueAgregado(_Cols.Emp_id, _Cols.Monedero_id, _Fila.Item("Id")) = False Then
                     With _Insert
                         ' One TInsert and one TUpdate are reused across rows; Clear resets table,
@@ -1432,7 +1431,7 @@ Public Class TMonederoPlan
     End Function
     ''' <summary>
     ''' True only when the query runs and finds the article in the plan. A query failure is logged
-    ''' and also gives False.
+    ''' and thrown.
     ''' </summary>
     Private Function YaFueAgregado(ByVal pEmpId As Integer, ByVal pMonederoId As Integer, ByVal pArticuloId As String) As Boolean
 
@@ -1453,11 +1452,11 @@ Public Class TMonederoPlan
                 Return _Qry.RowCount > 0
             Else
                 Save_Msg(Me, _Qry.MSG_Error, "YaFueAgregado")
-                Return False
+                Throw New Exception(_Qry.MSG_Error)
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
-            Return False
+            Throw
         End Try
 
     End Function
