@@ -799,7 +799,7 @@ Public Class TListaPrecios
     ''' <summary>
     ''' Each row of pData needs Id, EAN, Desc_Alterna and Precio, as returned by
     ''' Consultar_Lista_Articulos_En_Detalle. No transaction is used. A row whose update fails is
-    ''' only logged, the loop continues, and the call still returns True.
+    ''' logged and ends the call with False; rows updated before it stay updated.
     ''' </summary>
     Public Function Actualizar_Articulo(ByVal pData As DataTable) As Boolean
         Try
@@ -836,6 +836,8 @@ Public Class TListaPrecios
                 Update.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(Rows("Id")))
                 If Not Update.Execute Then
                     Save_Msg(Me, Update.MSG_Error, "Actualizar_Articulo")
+                    _MsgError = Update.MSG_Error
+                    Return False
                 End If
             Next
             Return True
