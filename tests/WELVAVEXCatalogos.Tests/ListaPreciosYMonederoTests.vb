@@ -45,6 +45,22 @@ Public Class ListaPreciosYMonederoTests
     End Sub
 
     <Fact>
+    Public Sub ListaPreciosClientes_AsistentePorTipo_ReactivaSoloEseTipo()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Cliente Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From PV_Lista_Precios_Clientes Where Emp_Id = @p0", vEmpresa)
+        For Each vTipo In {1, 2}
+            Escalar("Insert Into Cliente (Emp_Id, Cliente_Id, Cliente_Nombre, Tipo_Id) Values (@p0, @p1, 'Cliente', @p2)", vEmpresa, 600 + vTipo, vTipo)
+            Escalar("Insert Into PV_Lista_Precios_Clientes (Emp_Id, ListaP_Id, Cliente_Id, Cliente_Estado) Values (@p0, 1, @p1, 'I')", vEmpresa, 600 + vTipo)
+        Next
+        Dim vLista As New TListaPreciosCliente(Conexion())
+        Assert.True(vLista.Ejecutar_Clientes_Wizard(New ParamFilter With {.Empresa = vEmpresa, .Id = 1, .Clientes = "Todos", .Filtro = "1"}), vLista.MSG_Error)
+        Dim vSql = "Select Cliente_Estado From PV_Lista_Precios_Clientes Where Emp_Id = @p0 And ListaP_Id = 1 And Cliente_Id = @p1"
+        Assert.Equal("A", CStr(Escalar(vSql, vEmpresa, 601)))
+        Assert.Equal("I", CStr(Escalar(vSql, vEmpresa, 602)))
+    End Sub
+
+    <Fact>
     Public Sub MonederoPlan_ReemplazarCategorias_NoDuplicaLasAnteriores()
         Dim vEmpresa = Empresa_Nueva()
         Escalar("Delete From Monedero_Plan_Categorias Where Emp_Id = @p0", vEmpresa)
