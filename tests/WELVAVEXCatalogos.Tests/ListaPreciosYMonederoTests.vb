@@ -78,6 +78,27 @@ Public Class ListaPreciosYMonederoTests
     End Sub
 
     <Fact>
+    Public Sub MonederoTarjeta_DigitadaEnFormaDePago_SeCarga()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vTarjeta = "M" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Delete From Monedero_Plan Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Monedero_Plan_Sucursal Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Monedero_Plan (Emp_Id, Monedero_Id, Monedero_Estado, Monedero_Desde, Monedero_Limite_Uso, Monedero_Acum_Sig_Compra) Values (@p0, 1, 1, @p1, @p2, 1)",
+                vEmpresa, Today.AddDays(-1), Today.AddDays(30))
+        Escalar("Insert Into Monedero_Plan_Sucursal (Emp_Id, Monedero_Id, Suc_Id) Values (@p0, 1, 3)", vEmpresa)
+        Escalar("Insert Into Monedero_Tarjetas (Emp_Id, Monedero_Id, MonederoTarj_Id, MonederoTarj_Activa, MonederoTarj_Activacion, MonederoTarj_Cliente_Id, " &
+                "MonederoTarj_Suc_Id, MonederoTarj_Caja_Id, MonederoTarj_Usuario_Id, MonederoTarj_Saldo, Monedero_Primer_Nombre, MonederoTarj_Ingreso, MonederoTarj_UltCompra, Monedero_Fecha_Nacimiento, " &
+                "MonederoTarj_Acumulado, MonederoTarj_Cancelado, MonederoTarj_Mon_Compra, Monedero_Nivel1, Monedero_Nivel2, Monedero_Nivel3, Monedero_Nivel4) " &
+                "Values (@p0, 1, @p1, 1, @p2, 0, 3, 1, 1, 250, 'Ana', @p2, @p2, @p3, 0, 0, 0, '1', '1', '1', '1')",
+                vEmpresa, vTarjeta, Today, #5/4/1990#)
+        Dim vMonedero As New TMonederoTarjeta(Conexion())
+        vMonedero.Verificar_TarjetaDigitadoPantallaFP(vEmpresa, 3, 1, 1, vTarjeta)
+        Assert.Equal("", vMonedero.Col.MSG)
+        Assert.Equal(vTarjeta, vMonedero.Col.MonederoTarj_id)
+        Assert.Equal("Ana", vMonedero.Col.Primer_Nombre)
+    End Sub
+
+    <Fact>
     Public Sub MonedaCambio_CargadaPorFecha_ModificaEsaTasa()
         Dim vEmpresa = Empresa_Nueva()
         Escalar("Delete From Moneda_Cambio Where Emp_Id = @p0", vEmpresa)
