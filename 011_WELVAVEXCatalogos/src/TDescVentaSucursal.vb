@@ -190,6 +190,8 @@ Public Class TDescVentaSucursal
                         }).ToList()
                 End If
             Else
+                Save_Msg(Me, qry.MSG_Error, "Lista")
+                _MsgError = qry.MSG_Error
                 ListaDescuento = Nothing
             End If
 

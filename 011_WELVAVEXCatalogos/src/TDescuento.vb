@@ -329,6 +329,8 @@ Public Class TDescuento
                     _listaRetorno = (From A In SQL.Data.Rows Select New TRegDescuento With {.Descuento_Id = A("ID"), .Nombre = A("Nombre")}).ToList()
                 End If
             Else
+                Save_Msg(Me, SQL.MSG_Error, "Lista")
+                _MsgError = SQL.MSG_Error
                 _listaRetorno = Nothing
             End If
             Return _listaRetorno

@@ -267,6 +267,8 @@ Public Class TDescuentoVentaCategoria : Inherits WELVAVEX.AccesoTablas.TManagerT
       Else
         ' Nothing means the query failed, while no rows gives an empty list, so callers must
         ' check for both.
+        WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Tabla.MSG_Error, "Lista")
+        _MsgError = Tabla.MSG_Error
         oLista = Nothing
       End If
       Return oLista

@@ -201,6 +201,8 @@ Public Class TDescuentoVentaCliente
                             }).ToList()
                 End If
             Else
+                Save_Msg(Me, MySql.MSG_Error, "Lista_Clientes_Wizard")
+                _MsgError = MySql.MSG_Error
                 _List = Nothing
             End If
 

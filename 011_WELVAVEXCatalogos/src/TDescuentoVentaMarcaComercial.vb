@@ -138,6 +138,8 @@ Public Class TDescuentoVentaMarcaComercial
                            }).ToList
                     End If
                 Else
+                    Save_Msg(Me, .MSG_Error, "Lista")
+                    _MsgError = .MSG_Error
                     _Tabla = Nothing
                 End If
                 ' The result is an empty list when there are no rows, and Nothing when the query

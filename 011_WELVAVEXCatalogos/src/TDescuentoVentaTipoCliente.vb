@@ -251,6 +251,8 @@ Public Class TDescuentoVentaTipoCliente
                          .Descuento_Id = A("Descuento_ID"), .Tipo_Cliente = A("Tipo_Cliente_Id"), .Activo = A("Descuento_Activo")}).ToList()
                 End If
             Else
+                Save_Msg(Me, mQuery.MSG_Error, "Lista")
+                _MsgError = mQuery.MSG_Error
                 pLista = Nothing
             End If
 
