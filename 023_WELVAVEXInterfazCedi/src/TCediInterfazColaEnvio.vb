@@ -150,6 +150,7 @@ Public Class TCediInterfazColaEnvio
                 .SetValue("Cola_Msg_Error", New TValue(_Cols.Cola_Msg_Error))
                 ' Modify also moves Cola_Fecha to the current time.
                 .SetValue("Cola_Fecha", New TValue(Now))
+                .Where(New TField("Cola_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cola_Id))
                 If .Execute Then
                     Return True
                 Else
