@@ -127,17 +127,16 @@ Partial Public Class TFactura
                     .Into("Factura_Error", New TValue(rwit("Factura_Error")))
                     .Into("Factura_FE_Exitosa", New TValue(rwit("Factura_FE_Exitosa")))
                 End With
-                ' A failed insert is only logged through Save_Msg and the loop carries on, so the
-                ' remaining rows are still committed and the method still returns True.
+                ' A failed insert is logged through Save_Msg and throws, so the batch is rolled
+                ' back and the method returns False.
                 If Not qInsert.Execute() Then
                     Save_Msg(Me, qInsert.MSG_Error, "BitacoraFE_Insert")
+                    Throw New Exception(qInsert.MSG_Error)
                 End If
             Next
             _Transaccion.Commit()
             Return True
         Catch ex As Exception
-            ' Only an exception rolls the batch back. Rows that failed through Execute returning
-            ' False never reach this point.
             _Transaccion.RollBack()
             _MsgError = ex.Message
             Return False
