@@ -934,10 +934,11 @@ Public Class TFacturaObservacion
     End Sub
 
     ''' <summary>
-    ''' Renames only the Seg_Menu row in module 1. The Opcion_Url written by InsertarMenu still
-    ''' carries the old name. A failed update is logged but _MsgError is left unchanged.
+    ''' Renames only the Seg_Menu row in pModulo, module 1 unless given. The Opcion_Url written by
+    ''' InsertarMenu still carries the old name. A failed update is logged but _MsgError is left
+    ''' unchanged.
     ''' </summary>
-    Private Sub ActualizarMenu(ByVal pMenuId As Integer, ByVal pMenuNombre As String)
+    Private Sub ActualizarMenu(ByVal pMenuId As Integer, ByVal pMenuNombre As String, Optional ByVal pModulo As Long = 1)
         Try
 
             Dim lSql As New TUpdate(_Transaccion.Conexion)
@@ -945,7 +946,7 @@ Public Class TFacturaObservacion
             lSql.Table = "Seg_Menu"
             lSql.SetValue("Menu_Nombre", New TValue(pMenuNombre))
             lSql.SetValue("Menu_Nombre_Corto", New TValue(pMenuNombre))
-            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
             lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
             If Not lSql.Execute Then
@@ -964,7 +965,7 @@ Public Class TFacturaObservacion
     ''' Seg_Menu row last. Running it in another order would try to delete rows that others
     ''' still point to.
     ''' </summary>
-    Private Function BorrarMenu(ByVal pMenuId As Integer) As Boolean
+    Private Function BorrarMenu(ByVal pMenuId As Integer, Optional ByVal pModulo As Long = 1) As Boolean
         Try
 
             Dim lSql As New TDelete(_Transaccion.Conexion)
@@ -972,7 +973,7 @@ Public Class TFacturaObservacion
             lSql.Table = "Seg_Menu_Opciones_x_Usuario"
             ' Every step here is limited to Modulo_Id 1, whatever module the menu was created
             ' in.
-            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
             lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
             If Not lSql.Execute Then
@@ -983,7 +984,7 @@ Public Class TFacturaObservacion
                 lSql.Clear()
                 lSql.Table = "Seg_Menu_Opciones_x_Rol"
 
-                lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                 lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not lSql.Execute Then
@@ -992,7 +993,7 @@ Public Class TFacturaObservacion
                     lSql.Clear()
                     lSql.Table = "Seg_Menu_x_Usuario"
 
-                    lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                    lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                     lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                     If Not lSql.Execute Then
@@ -1001,7 +1002,7 @@ Public Class TFacturaObservacion
                         lSql.Clear()
                         lSql.Table = "Seg_Menu_x_Rol"
 
-                        lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                        lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                         lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                         If Not lSql.Execute Then
@@ -1010,7 +1011,7 @@ Public Class TFacturaObservacion
                             lSql.Clear()
                             lSql.Table = "Seg_Menu_Favoritos"
 
-                            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                            lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                             lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                             If Not lSql.Execute Then
@@ -1019,7 +1020,7 @@ Public Class TFacturaObservacion
                                 lSql.Clear()
                                 lSql.Table = "Seg_Menu_Opciones"
 
-                                lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                                lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                                 lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                                 If Not lSql.Execute Then
@@ -1028,7 +1029,7 @@ Public Class TFacturaObservacion
                                     lSql.Clear()
                                     lSql.Table = "Seg_Menu"
 
-                                    lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(1))
+                                    lSql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo))
                                     lSql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
 
                                     If Not lSql.Execute Then
@@ -1337,7 +1338,7 @@ Public Class TFacturaObservacion
     ''' <summary>
     ''' Same mapping and decision as VerificarMenu, but the menu is looked up and created in
     ''' module pModulo, with the given URL and image. Renaming through ActualizarMenu and
-    ''' deleting through BorrarMenu still act only on Modulo_Id 1.
+    ''' deleting through BorrarMenu act on pModulo as well.
     ''' </summary>
     Public Sub VerificarMenu_modulo(ByVal pRolId As Integer, ByVal pUsuarioId As Integer, ByVal pModulo As Long, ByVal pUrl As String, ByVal pImagen As String)
         Dim mMenuId As Integer = 0
@@ -1454,11 +1455,11 @@ Public Class TFacturaObservacion
                 If lSql.RowCount = 0 Then 'Insertar
                     Call InsertarMenu_Modulo(mMenuId, mMenuPadre, _Cols.Nombre, pRolId, pUsuarioId, pModulo, pUrl, pImagen, _Cols.Observ_Id)
                 Else 'Actualiza Nombre
-                    Call ActualizarMenu(mMenuId, _Cols.Nombre)
+                    Call ActualizarMenu(mMenuId, _Cols.Nombre, pModulo)
                 End If
             Else
                 If lSql.RowCount > 0 Then 'Borrar
-                    Call BorrarMenu(mMenuId)
+                    Call BorrarMenu(mMenuId, pModulo)
                 End If
             End If
         Else
