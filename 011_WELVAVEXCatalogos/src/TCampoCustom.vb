@@ -521,7 +521,7 @@ Public Class TCampoCustom
                 Qry.Into("Menu_Id", New TValue(pMenuId))
                 Qry.Into("Opcion_Id", New TValue(1))
                 Qry.Into("Opcion_Nombre", New TValue("Detalle"))
-                Qry.Into("Opcion_Url", New TValue(_RutaDetalle & "?Campo=" & _Cols.Campo_Id & "&Tabla=" & _Cols.Tabla_Id & "&TablaNombre=" & pNombre))
+                Qry.Into("Opcion_Url", New TValue(_RutaDetalle & "?Campo=" & _Cols.Campo_Id & "&Tabla=" & _Cols.Tabla_Id & "&TablaNombre=" & System.Uri.EscapeDataString(pNombre)))
                 Qry.Into("Opcion_Imagen", New TValue("detalle.ico"))
                 Qry.Into("Opcion_Validar", New TValue(0))
                 If Qry.Execute Then 'si se inserta en la tabla Seg_Menu_Opciones, se inserta en la tabla Seg_Menu_x_Rol

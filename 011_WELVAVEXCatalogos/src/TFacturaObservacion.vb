@@ -875,8 +875,8 @@ Public Class TFacturaObservacion
                 lSql.Into("Opcion_Nombre", New TValue("Detalle"))
                 ' Example: for Observ_Id 3 and name X this gives
                 ' "Detail/FrmFacturaObservacionCustomDetail.aspx?Observ=3&FacturaObservacion=X".
-                ' The name is appended exactly as entered.
-                lSql.Into("Opcion_Url", New TValue(_RutaDetalle + "?Observ=" & _Cols.Observ_Id & "&FacturaObservacion=" + pNombre))
+                ' The name is escaped for the query string.
+                lSql.Into("Opcion_Url", New TValue(_RutaDetalle + "?Observ=" & _Cols.Observ_Id & "&FacturaObservacion=" + System.Uri.EscapeDataString(pNombre)))
                 lSql.Into("Opcion_Imagen", New TValue("detalle.ico"))
                 lSql.Into("Opcion_Validar", New TValue(0))
 
