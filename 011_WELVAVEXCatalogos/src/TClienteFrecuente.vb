@@ -1169,7 +1169,7 @@ Public Class TClienteFrecuente
     End Function
 
     ''' <summary>
-    ''' A failed query is logged and reported as "not added", so the insert is tried anyway.
+    ''' A failed query is logged and thrown, so Asociar_Articulos returns False.
     ''' </summary>
     Private Function YaFueAgregado(ByVal pEmpId As Integer, ByVal pCFId As Integer, ByVal pArticuloId As String) As Boolean
         Try
@@ -1186,11 +1186,11 @@ Public Class TClienteFrecuente
                 Return (Query.RowCount > 0)
             Else
                 MENSAJES.Metodos.Save_Msg(Me, Query.MSG_Error, "YaFueAgregado")
-                Return False
+                Throw New Exception(Query.MSG_Error)
             End If
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
-            Return False
+            Throw
         End Try
     End Function
 
