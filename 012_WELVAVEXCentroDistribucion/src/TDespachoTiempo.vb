@@ -504,7 +504,8 @@ Public Class TDespachoTiempo
 
     ''' <summary>
     ''' Next Detalle_Id within one sub-order. MAX over no rows gives a single NULL row, so the first
-    ''' entry gets 1. With an existing maximum of 7 the next is 8. A failed query also yields 1.
+    ''' entry gets 1. With an existing maximum of 7 the next is 8. A failed query throws with the
+    ''' query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim nInstruc As New TQuery(_Transaccion.Conexion)
@@ -524,7 +525,7 @@ Public Class TDespachoTiempo
                 Return nInstruc.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(nInstruc.MSG_Error)
         End If
     End Function
 

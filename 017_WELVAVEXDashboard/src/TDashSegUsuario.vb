@@ -556,7 +556,7 @@ Public Class TDashSegUsuario
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -300,7 +300,7 @@ Public Class TEcoArticuloImagenes
                 Return oSel.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(oSel.MSG_Error)
         End If
     End Function
 End Class

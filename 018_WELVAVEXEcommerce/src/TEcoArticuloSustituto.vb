@@ -390,8 +390,7 @@ Public Class TEcoArticuloSustituto
                 Return 1
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            Throw New Exception(Qry.MSG_Error)
         End If
     End Function
 #End Region

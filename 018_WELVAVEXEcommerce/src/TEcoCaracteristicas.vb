@@ -411,8 +411,8 @@ Public Class TEcoCaracteristicas
 
     ''' <summary>
     ''' Ids are numbered per company, not per article: the highest Caract_Id of the company plus
-    ''' one. For example, a highest id of 41 gives 42. A company with no rows, or a failed query,
-    ''' gives 1.
+    ''' one. For example, a highest id of 41 gives 42. A company with no rows gives 1; a failed
+    ''' query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -429,7 +429,7 @@ Public Class TEcoCaracteristicas
                 Return Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Q.MSG_Error)
         End If
 
     End Function

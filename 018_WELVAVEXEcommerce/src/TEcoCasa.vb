@@ -312,8 +312,7 @@ Public Class TEcoCasa
                 Return oQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, the same as an empty company.
-            Return 1
+            Throw New Exception(oQuery.MSG_Error)
         End If
     End Function
 End Class

@@ -494,7 +494,7 @@ Public Class TEcoCategoriaArticulo
 
     ''' <summary>
     ''' The next Id is the per-company maximum plus one. It is 1 when the company has no categories
-    ''' yet (MAX returns NULL) and also 1 when the query fails.
+    ''' yet (MAX returns NULL); a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim query As New TQuery(_Transaccion.Conexion)
@@ -510,7 +510,7 @@ Public Class TEcoCategoriaArticulo
                 Return query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(query.MSG_Error)
         End If
     End Function
 

@@ -467,8 +467,8 @@ Public Class TEcoEmpresa
     End Sub
     ''' <summary>
     ''' Next key is MAX(Emp_Id) + 1. For example, with a maximum of 41 it returns 42. An empty
-    ''' table yields a DBNull maximum and returns 1. A failed query also returns 1, so the
-    ''' caller cannot distinguish it from an empty table.
+    ''' table yields a DBNull maximum and returns 1. A failed query throws with the query's
+    ''' error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(Me._Transaccion.Conexion)
@@ -483,7 +483,7 @@ Public Class TEcoEmpresa
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 #End Region

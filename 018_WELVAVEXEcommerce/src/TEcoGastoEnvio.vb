@@ -418,8 +418,8 @@ Public Class TEcoGastoEnvio
 
     ''' <summary>
     ''' Returns the largest Gasto_Id in the whole table, with no company or branch filter. For
-    ''' example, rows with ids 3 and 7 give 7. It returns 1 when the table is empty (MAX is NULL) or
-    ''' when the query fails to open.
+    ''' example, rows with ids 3 and 7 give 7. It returns 1 when the table is empty (MAX is NULL) and
+    ''' throws with the query's error when the query fails to open.
     ''' </summary>
     Protected Overloads Overrides Function GetNext_Identity() As Long
         Dim Sql As AccesoDatos.TQuery
@@ -434,7 +434,7 @@ Public Class TEcoGastoEnvio
                 Return Sql.Data.Rows(0)("Maximo")
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 

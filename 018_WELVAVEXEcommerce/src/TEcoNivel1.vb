@@ -390,7 +390,7 @@ Public Class TEcoNivel1
 
     ''' <summary>
     ''' Ids are numbered per company: the highest Nivel1_id for _Cols.Emp_Id plus one, e.g. 7 gives
-    ''' 8. A company with no rows, or a failed query, gives 1.
+    ''' 8. A company with no rows gives 1; a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim DT As TQuery
@@ -406,7 +406,7 @@ Public Class TEcoNivel1
                     GetNext_Identity = DT.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                GetNext_Identity = 1
+                Throw New Exception(DT.MSG_Error)
             End If
         End With
     End Function

@@ -369,8 +369,8 @@ Public Class TEcoNivel2
 
     ''' <summary>
     ''' The next id is the company's highest Nivel2_id plus one, counted across all parents. For
-    ''' example, a maximum of 7 gives 8. With no rows MAX is null and 1 is returned, and a failed
-    ''' query also returns 1.
+    ''' example, a maximum of 7 gives 8. With no rows MAX is null and 1 is returned; a failed
+    ''' query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim lQuery As New TQuery(_Transaccion.Conexion)
@@ -384,7 +384,7 @@ Public Class TEcoNivel2
                 Return lQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(lQuery.MSG_Error)
         End If
     End Function
 

@@ -335,8 +335,7 @@ Public Class TEcoPregFrecuentes
                 Return SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, the same as a company with no rows.
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
     End Function
 End Class

@@ -181,8 +181,7 @@ Public Class TEcoPromocionTerminoCondicion
                 Return (Tabla.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1, so the caller gets no error signal from here.
-            Return 1
+            Throw New Exception(Tabla.MSG_Error)
         End If
     End Function
 

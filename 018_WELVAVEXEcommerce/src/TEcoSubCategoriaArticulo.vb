@@ -402,7 +402,7 @@ Public Class TEcoSubCategoriaArticulo
     ''' <summary>
     ''' The next id is the highest SubCategoria_Id within the same Emp_Id and Categoria_Id plus one,
     ''' so ids restart in each category. For example, a maximum of 7 gives 8. No rows (MAX is null)
-    ''' or a failed query both give 1.
+    ''' give 1; a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim oTQ As New TQuery(Me._Transaccion.Conexion)
@@ -419,7 +419,7 @@ Public Class TEcoSubCategoriaArticulo
                 Return oTQ.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(oTQ.MSG_Error)
         End If
     End Function
 

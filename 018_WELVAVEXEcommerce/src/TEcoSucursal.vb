@@ -675,8 +675,8 @@ Public Class TEcoSucursal
 
     ''' <summary>
     ''' Returns MAX(Suc_Id) + 1 within Col.Emp_Id. It returns 1 when the company has no branches,
-    ''' because MAX gives NULL, and also when the query fails. This method has no Try, so an
-    ''' exception reaches the caller's Catch.
+    ''' because MAX gives NULL. A failed query throws with the query's error. This method has no
+    ''' Try, so an exception reaches the caller's Catch.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Tabla As New TQuery(_Transaccion.Conexion)
@@ -695,7 +695,7 @@ Public Class TEcoSucursal
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Tabla.MSG_Error)
         End If
     End Function
 
