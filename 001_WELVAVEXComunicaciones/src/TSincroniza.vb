@@ -65,7 +65,7 @@ Public Class TSincroniza
                     Return .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -368,7 +368,7 @@ Public Class TSegClientes
                 If IsDBNull(.Data.Rows(0)("Maximo")) Then Return 1
                 Return CLng(.Data.Rows(0)("Maximo") + 1)
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -276,7 +276,7 @@ Namespace WELVAVEX.Seguridad
                     Return objsql.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(objsql.MSG_Error)
             End If
         End Function
 

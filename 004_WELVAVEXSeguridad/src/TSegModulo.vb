@@ -693,7 +693,8 @@ Namespace WELVAVEX.Seguridad
         End Sub
 
         ''' <summary>
-        ''' The next id is MAX+1, so 7 becomes 8. An empty table or a failed query yields 1.
+        ''' The next id is MAX+1, so 7 becomes 8. An empty table yields 1; a failed query throws with
+        ''' the query's error.
         ''' </summary>
         Protected Overrides Function GetNext_Identity() As Long
             Dim pQuery As New TQuery(_Transaccion.Conexion)
@@ -706,7 +707,7 @@ Namespace WELVAVEX.Seguridad
                     Return pQuery.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(pQuery.MSG_Error)
             End If
         End Function
 

@@ -197,7 +197,7 @@ Public Class TSegPasswordHistorico
     ''' <summary>
     ''' Entries are numbered per user: the highest Historia_Id for this user plus one. For example,
     ''' if the user's highest entry is 4, the next is 5. A user with no rows gets NULL from MAX, so
-    ''' numbering starts at 1. A failed query also yields 1.
+    ''' numbering starts at 1. A failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sql As New TQuery(_Transaccion.Conexion)
@@ -211,7 +211,7 @@ Public Class TSegPasswordHistorico
                 Return CLng(Sql.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 

@@ -668,14 +668,14 @@ Namespace WELVAVEX.Seguridad
 
             If Qry.Open() Then
                 ' MAX over an empty Seg_Rol returns one row holding NULL, not zero rows, so the
-                ' first role gets Id 1. A query that fails to open also yields 1.
+                ' first role gets Id 1. A query that fails to open throws with the query's error.
                 If IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
                     Return 1
                 Else
                     Return Qry.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(Qry.MSG_Error)
             End If
         End Function
 

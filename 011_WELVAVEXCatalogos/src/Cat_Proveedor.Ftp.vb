@@ -207,8 +207,7 @@ Public Class TProveedor_Ftp
                 Return Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1.
-            Return 1
+            Throw New Exception(Q.MSG_Error)
         End If
     End Function
 

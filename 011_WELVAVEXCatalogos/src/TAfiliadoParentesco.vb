@@ -275,7 +275,7 @@ Public Class TAfiliadoParentesco
 
     ''' <summary>
     ''' The next key is MAX(Parentesco_Id) + 1. For example, if the highest Id is 7, this
-    ''' returns 8. An empty table gives NULL, and a failed query also returns 1.
+    ''' returns 8. An empty table gives NULL, so 1; a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Tabla As New TQuery(_Transaccion.Conexion)
@@ -289,7 +289,7 @@ Public Class TAfiliadoParentesco
                 Return _Tabla.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New System.Exception(_Tabla.MSG_Error)
         End If
     End Function
 

@@ -748,8 +748,8 @@ Public Class TCategoriaFavoritos
 
     ''' <summary>
     ''' Returns the company's highest Categoria_Orden plus one. A company with no rows (MAX is
-    ''' DBNull) starts at 1, and so does a failed query. There is no Try here, so exceptions reach
-    ''' the caller's handler. Example: a maximum of 7 gives 8.
+    ''' DBNull) starts at 1; a failed query throws with its error. There is no Try here, so
+    ''' exceptions reach the caller's handler. Example: a maximum of 7 gives 8.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim sellast As WELVAVEX.AccesoDatos.TQuery
@@ -767,7 +767,7 @@ Public Class TCategoriaFavoritos
                     Return CLng(.Data.Rows(0)("Maximo") + 1)
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -352,7 +352,7 @@ Public Class TComision
     ''' <summary>
     ''' Ids are numbered per company: the next one is the highest Comision_Id for this Emp_Id plus
     ''' one, so with 7 as the highest the new plan gets 8. A company with no plans gives a DBNull
-    ''' maximum and starts at 1. A failed query also returns 1.
+    ''' maximum and starts at 1. A failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(Me._Transaccion.Conexion)
@@ -366,7 +366,7 @@ Public Class TComision
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 End Class

@@ -496,8 +496,8 @@ Public Class TDescuentoVentaCliente
 
     ''' <summary>
     ''' The next id is the highest Descuento_id of the company plus one. For example, a highest
-    ''' value of 7 gives 8. It returns 1 when the company has no rows (MAX is null) and also
-    ''' when the query fails.
+    ''' value of 7 gives 8. It returns 1 when the company has no rows (MAX is null); a failed
+    ''' query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim MyQuery As New TQuery(Me._Transaccion.Conexion)
@@ -515,7 +515,7 @@ Public Class TDescuentoVentaCliente
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -239,7 +239,7 @@ Public Class TDirecciones
     End Sub
     ''' <summary>
     ''' Next number = highest Entrega_id for Col.Emp_id plus 1. MAX returns DBNull when the company
-    ''' has no rows, which gives 1. A failed query also gives 1.
+    ''' has no rows, which gives 1. A failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Consulta As New WELVAVEX.AccesoDatos.TQuery(Transaccion.Conexion)
@@ -254,7 +254,7 @@ Public Class TDirecciones
                 Return (Consulta.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(Consulta.MSG_Error)
         End If
     End Function
 

@@ -463,7 +463,7 @@ Public Class TEmpleado
                 Return Tbl.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Tbl.MSG_Error)
         End If
     End Function
 

@@ -387,7 +387,7 @@ Public Class TFormat_Ticket_Encabezado
         End With
     End Sub
     ''' <summary>
-    ''' An empty table (MAX is DBNull) gives 1, and so does a failed query.
+    ''' An empty table (MAX is DBNull) gives 1; a failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim RG As New TQuery(_Transaccion.Conexion)
@@ -400,7 +400,7 @@ Public Class TFormat_Ticket_Encabezado
                 Return RG.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(RG.MSG_Error)
         End If
     End Function
     ''' <summary>

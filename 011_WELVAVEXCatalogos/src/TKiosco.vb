@@ -144,7 +144,8 @@ Public Class TKiosco
 
     ''' <summary>
     ''' The next id is the table maximum plus one, e.g. ids 3 and 7 give 8. Gaps left by deleted
-    ''' kiosks are not reused. An empty table (MAX is DBNull) and a failed query both give 1.
+    ''' kiosks are not reused. An empty table (MAX is DBNull) gives 1; a failed query throws with
+    ''' its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim L_Query As New TQuery(_Transaccion.Conexion)
@@ -160,7 +161,7 @@ Public Class TKiosco
                 Return L_Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(L_Query.MSG_Error)
         End If
     End Function
     ''' <summary>
