@@ -2374,7 +2374,8 @@ GO
 -- 011_WELVAVEXCatalogos/src/TTallerEstado.vb:72
 CREATE TABLE Taller_Reparacion_Estados (
     Estado_Id int NULL,
-    Estado_Nombre varchar(255) NULL
+    Estado_Nombre varchar(255) NULL,
+    Estado_Descripcion varchar(255) NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TTallerRepuesto.vb:38
