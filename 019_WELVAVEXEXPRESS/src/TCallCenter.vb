@@ -488,15 +488,14 @@ Public Class TCallCenter
         Sql.From(New TFrom("Exp_CallCenter", "A", True))
         Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
         If Sql.Open Then
-            ' With no call centers for the company, MAX returns NULL and numbering starts at
-            ' 1. A failed query also returns 1.
+            ' With no call centers for the company, MAX returns NULL and numbering starts at 1.
             If IsDBNull(Sql.Data.Rows(0)("Maximo")) Then
                 Return 1
             Else
                 Return Sql.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 End Class

@@ -266,15 +266,14 @@ Public Class TColor
         oSelect.From(New TFrom("Exp_Color", "A", True))
         oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
         If oSelect.Open Then
-            ' MAX over a company with no colors yields DBNull, so its first color gets 1. A
-            ' failed query also falls back to 1.
+            ' MAX over a company with no colors yields DBNull, so its first color gets 1.
             If IsDBNull(oSelect.Data.Rows(0)("Maximo")) Then
                 Return 1
             Else
                 Return oSelect.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New System.Exception(oSelect.MSG_Error)
         End If
     End Function
 #End Region

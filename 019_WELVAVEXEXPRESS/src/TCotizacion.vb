@@ -1450,15 +1450,14 @@ Public Class TCotizacion
         _SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
 
         If _SQL.Open Then
-            ' With no quotes yet for the pair, MAX returns NULL, so numbering starts at 1. A
-            ' failed query also returns 1.
+            ' With no quotes yet for the pair, MAX returns NULL, so numbering starts at 1.
             If IsDBNull(_SQL.Data.Rows(0).Item("Maximo")) Then
                 Return 1
             Else
                 Return _SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_SQL.MSG_Error)
         End If
     End Function
 End Class

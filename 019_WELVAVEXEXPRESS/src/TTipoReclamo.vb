@@ -232,7 +232,7 @@ Public Class TTipoReclamo
     ''' <summary>
     ''' Next number is MAX(Tipo_id) + 1 within the company in Col.Emp_id, so each company numbers
     ''' its types from 1 on its own. Example: highest 7 gives 8; no rows makes MAX null and gives 1.
-    ''' A failed query also gives 1.
+    ''' A failed query throws with its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Qry As New TQuery(_Transaccion.Conexion)
@@ -251,7 +251,7 @@ Public Class TTipoReclamo
                     GetNext_Identity = .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                GetNext_Identity = 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

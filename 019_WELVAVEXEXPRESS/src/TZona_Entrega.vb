@@ -205,7 +205,7 @@ Public Class TZona_Entrega
     ''' <summary>
     ''' Returns the company's highest Zona_id plus one, so gaps are not reused. For example,
     ''' zones 1, 2 and 5 give 6. A company with no zones gets 1 because MAX is NULL. The method
-    ''' also returns 1 when the query fails to open.
+    ''' throws with the query's error when the query fails to open.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim pQuery As New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -220,7 +220,7 @@ Public Class TZona_Entrega
             End If
 
         Else
-            Return 1
+            Throw New Exception(pQuery.MSG_Error)
         End If
 
     End Function

@@ -404,7 +404,7 @@ Public Class TBonificacion
     ''' <summary>
     ''' Ids are numbered per company as MAX(Bonificacion_Id) + 1 within Emp_id. If the company's
     ''' highest id is 7, this returns 8. With no rows MAX yields NULL and this returns 1, and a
-    ''' failed query also returns 1.
+    ''' failed query throws with its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim MQuery As TQuery
@@ -420,7 +420,7 @@ Public Class TBonificacion
                 Return MQuery.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(MQuery.MSG_Error)
         End If
     End Function
 

@@ -495,8 +495,9 @@ Public Class TRetiroCaja
 #Region "Otras Funciones"
 
     ''' <summary>
-    ''' The next id is the highest Retiro_id in the closing plus one, or 1 when the closing has none
-    ''' or the query fails. The inventory range is included, so ids 1, 2 and 100 give 101.
+    ''' The next id is the highest Retiro_id in the closing plus one, or 1 when the closing has none;
+    ''' a failed query throws with its error. The inventory range is included, so ids 1, 2 and 100
+    ''' give 101.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -515,7 +516,7 @@ Public Class TRetiroCaja
                 Return CType(Query.Data.Rows(0).Item("Maximo") + 1, Long)
             End If
         Else
-            Return 1
+            Throw New System.Exception(Query.MSG_Error)
         End If
     End Function
 

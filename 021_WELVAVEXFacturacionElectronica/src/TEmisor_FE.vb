@@ -444,8 +444,7 @@ Public Class TEmisor_FE
 				GetNext_Identity = myQuery.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			' A failed query also yields 1, and the insert then proceeds with that key.
-			GetNext_Identity = 1
+			Throw New Exception(myQuery.MSG_Error)
 		End If
 	End Function
 End Class

@@ -516,8 +516,8 @@ Public Class TReceptor_FE
 
     ''' <summary>
     ''' Returns MAX(ID) + 1 over the whole table. For example, a highest Id of 41 gives 42. An empty
-    ''' table yields a DBNull maximum and gives 1, and so does a failed query. Nothing is reserved,
-    ''' so the number is only claimed when the insert that uses it succeeds.
+    ''' table yields a DBNull maximum and gives 1; a failed query throws with its error. Nothing is
+    ''' reserved, so the number is only claimed when the insert that uses it succeeds.
     ''' </summary>
     Protected Function GetNext_Identity() As Long
         Dim _Q_Identity As New TQuery(_Conexion)
@@ -537,7 +537,7 @@ Public Class TReceptor_FE
                 Return _Q_Identity.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Q_Identity.MSG_Error)
         End If
     End Function
 

@@ -240,7 +240,8 @@ Public Class TSucursalIndicadorControl
     End Sub
 
     ''' <summary>
-    ''' Returns 1 when the table is empty, because MAX is DBNull, and also when the query fails.
+    ''' Returns 1 when the table is empty, because MAX is DBNull, and throws with the query's error
+    ''' when the query fails.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Inst As New TQuery(_Transaccion.Conexion)
@@ -256,7 +257,7 @@ Public Class TSucursalIndicadorControl
                 Return Inst.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Inst.MSG_Error)
         End If
     End Function
 End Class

@@ -287,7 +287,8 @@ Public Class TCediInterfazColaEnvio
     End Sub
 
     ''' <summary>
-    ''' Returns 1 both when the table is empty (MAX is null) and when the query fails to open.
+    ''' Returns 1 when the table is empty (MAX is null), and throws with the query's error when the
+    ''' query fails to open.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim pSelect As New TQuery(_Transaccion.Conexion)
@@ -302,7 +303,7 @@ Public Class TCediInterfazColaEnvio
                 Return pSelect.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(pSelect.MSG_Error)
         End If
     End Function
     Public Function ListParametros() As Boolean

@@ -1131,7 +1131,7 @@ Public Class TCatalogoConta
     ''' <summary>
     ''' The next ID is the largest numeric ID for the company and chain plus one, and non-numeric
     ''' IDs are ignored. Example: IDs "7", "12" and "X1" give 13. isnull turns an empty set into 0,
-    ''' so the first ID is 1. A failed query also returns 1 and saves no message.
+    ''' so the first ID is 1. A failed query throws with the query's error.
     ''' </summary>
     Public Function GetNext_IdentitySAP() As Long
         Dim lQuery = New TQuery(_TransaccionLDCOM.Conexion)
@@ -1147,7 +1147,7 @@ Public Class TCatalogoConta
                 Return lQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(lQuery.MSG_Error)
         End If
     End Function
 

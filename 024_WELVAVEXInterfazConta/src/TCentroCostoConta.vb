@@ -672,8 +672,8 @@ Public Class TCentroCostoConta
     End Function
 
     ''' <summary>
-    ''' Returns 1 both when the query fails and when no numeric ID exists, so a failure is not
-    ''' reported to the caller.
+    ''' Returns 1 when no numeric ID exists, and throws with the query's error when the query
+    ''' fails.
     ''' </summary>
     Public Function GetNext_IdentitySAP() As Long
         Dim SqlMax_Secuen As New TQuery(Me._TransaccionLDCOM.Conexion)
@@ -693,7 +693,7 @@ Public Class TCentroCostoConta
 
             ' ***********************************************************************
         Else
-            Return 1
+            Throw New System.Exception(SqlMax_Secuen.MSG_Error)
         End If
         ' ***********************************************************************
     End Function

@@ -434,7 +434,7 @@ Namespace WELVAVEX.PlanLealtad
         ''' <summary>
         ''' Next Color_id for the company in _Cols.Emp_id, taken as MAX(Color_id) + 1. Example: if
         ''' the company's highest id is 7, this returns 8. With no rows MAX is NULL and the result
-        ''' is 1; a failed query also gives 1.
+        ''' is 1; a failed query throws with its error.
         ''' </summary>
         Protected Overrides Function GetNext_Identity() As Long
             Dim Query As New TQuery(_Transaccion.Conexion)
@@ -448,7 +448,7 @@ Namespace WELVAVEX.PlanLealtad
                     Return CLng(Query.Data.Rows(0).Item("Maximo") + 1)
                 End If
             Else
-                Return 1
+                Throw New Exception(Query.MSG_Error)
             End If
         End Function
 

@@ -197,7 +197,7 @@ Namespace WELVAVEX.PlanLealtad
                     Return (pSql.Data.Rows(0).Item("Maximo") + 1)
                 End If
             Else
-                Return 1
+                Throw New Exception(pSql.MSG_Error)
             End If
         End Function
         Protected Overrides Sub Record_Load()

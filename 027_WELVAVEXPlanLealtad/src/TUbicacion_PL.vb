@@ -637,7 +637,7 @@ Namespace WELVAVEX.PlanLealtad
         ''' <summary>
         ''' Ubicacion_Id is numbered per company: the highest value for Emp_Id plus one. If the
         ''' largest is 41, the new address gets 42. A company with no addresses makes MAX return
-        ''' NULL, so numbering starts at 1. A query that fails to open also gives 1.
+        ''' NULL, so numbering starts at 1. A query that fails to open throws with its error.
         ''' </summary>
         Protected Overrides Function GetNext_Identity() As Long
             Dim vQuery As New TQuery(_Transaccion.Conexion)
@@ -654,7 +654,7 @@ Namespace WELVAVEX.PlanLealtad
                     Return vQuery.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(vQuery.MSG_Error)
             End If
         End Function
 

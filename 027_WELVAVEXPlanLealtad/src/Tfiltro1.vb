@@ -129,12 +129,11 @@ Namespace WELVAVEX.PlanLealtad
             SQL.Selected(New TMax(New TField("A", "Filtro1_Id"), "Maximo"))
             SQL.From(New TFrom("Socio_Frecuente_Filtro1", "A", True))
             If SQL.Open Then
-                ' An empty table gives a null maximum, so numbering starts at 1. A query that
-                ' fails to open also yields 1.
+                ' An empty table gives a null maximum, so numbering starts at 1.
                 If IsDBNull(SQL.Data.Rows(0).Item("Maximo")) Then Return 1
                 Return SQL.Data.Rows(0).Item("Maximo") + 1
             Else
-                Return 1
+                Throw New Exception(SQL.MSG_Error)
             End If
         End Function
 #End Region

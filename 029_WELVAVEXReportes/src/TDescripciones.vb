@@ -202,8 +202,8 @@ Public Class TDescripciones
         End With
     End Sub
     ''' <summary>
-    ''' With an empty table MAX gives NULL, so this returns 1. A failed query also returns 1. If the
-    ''' current maximum is 7, the result is 8.
+    ''' With an empty table MAX gives NULL, so this returns 1. A failed query throws with its error.
+    ''' If the current maximum is 7, the result is 8.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -218,7 +218,7 @@ Public Class TDescripciones
                 Return CLng(_Query.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(_Query.MSG_Error)
         End If
 
     End Function
