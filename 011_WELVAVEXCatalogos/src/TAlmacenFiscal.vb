@@ -334,7 +334,7 @@ Public Class TAlmacenFiscal
 
     ''' <summary>
     ''' Next number is the company's highest Almacen_Fiscal_Id plus one, e.g. max 7 gives 8. No rows
-    ''' yet (MAX is null) gives 1, and so does a failed query. _Cols.Emp_Id must already be set.
+    ''' yet (MAX is null) gives 1; a failed query throws its error. _Cols.Emp_Id must already be set.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Q As New TQuery(_Transaccion.Conexion)
@@ -348,7 +348,7 @@ Public Class TAlmacenFiscal
                 Return _Q.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Q.MSG_Error)
         End If
     End Function
 End Class

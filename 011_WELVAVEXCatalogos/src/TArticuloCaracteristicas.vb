@@ -268,7 +268,7 @@ Public Class TArticuloCaracteristicas
     End Sub
     ''' <summary>
     ''' Next id is the highest Caract_Id for this company and item plus one; highest 7 gives 8. No
-    ''' rows gives NULL, so 1. A failed query also gives 1, which can repeat an existing id. There
+    ''' rows gives NULL, so 1. A failed query throws with the query's error. There
     ''' is no Try here, so exceptions reach the caller's handler.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -285,7 +285,7 @@ Public Class TArticuloCaracteristicas
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 

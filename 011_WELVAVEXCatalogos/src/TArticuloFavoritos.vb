@@ -2016,7 +2016,7 @@ Public Class TArticuloFavoritos
     Protected Overrides Function GetNext_Identity() As Long
         ' Returns the next display position, not a table identity: the highest Articulo_Orden of
         ' _Cols.Emp_Id and _Cols.Categoria_Id plus one. Both ids must be set before the call. A
-        ' failed query also returns 1.
+        ' failed query throws with the query's error.
         Dim pQuery As New TQuery(_Transaccion.Conexion)
         With pQuery
             .Selected(New TMax(New TField("A", "Articulo_Orden"), "Maximo"))
@@ -2035,7 +2035,7 @@ Public Class TArticuloFavoritos
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -381,7 +381,7 @@ Public Class TArticuloPregFrecuentes
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 
@@ -401,7 +401,7 @@ Public Class TArticuloPregFrecuentes
                 Return Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
 

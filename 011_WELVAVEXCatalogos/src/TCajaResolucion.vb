@@ -1060,7 +1060,7 @@ Public Class TCajaResolucion
     ''' <summary>
     ''' Next Detalle_Id is MAX + 1 over the whole register (Emp_Id, Suc_Id, Caja_Id), not per
     ''' document type, so ids stay unique within a register across types. For example, existing 1, 2
-    ''' and 5 give 6. No rows gives NULL, which becomes 1. A failed Open also returns 1. There is no
+    ''' and 5 give 6. No rows gives NULL, which becomes 1. A failed Open throws its error. There is no
     ''' Try here, so an exception reaches the caller's Catch, as in Insert.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -1078,7 +1078,7 @@ Public Class TCajaResolucion
                     Return List.Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(List.MSG_Error)
             End If
         End With
     End Function

@@ -708,8 +708,7 @@ Public Class TCategoriaArticulo
                 Return sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, so Insert goes ahead with that id.
-            Return 1
+            Throw New Exception(sql.MSG_Error)
         End If
     End Function
 

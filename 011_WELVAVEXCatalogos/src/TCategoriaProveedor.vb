@@ -234,7 +234,7 @@ Public Class TCategoriaProveedor
                 Return Sqlstr.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sqlstr.MSG_Error)
         End If
     End Function
 End Class

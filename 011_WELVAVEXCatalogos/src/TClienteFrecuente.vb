@@ -1082,7 +1082,7 @@ Public Class TClienteFrecuente
 
     ''' <summary>
     ''' The next CF_Id for the company is MAX(CF_Id) + 1, or 1 when the company has no plans (MAX
-    ''' comes back DBNull) or the query fails. For example, existing ids 1, 2 and 7 give 8.
+    ''' comes back DBNull). A failed query throws its error. Existing ids 1, 2 and 7 give 8.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Item As New TQuery(Me._Transaccion.Conexion)
@@ -1098,7 +1098,7 @@ Public Class TClienteFrecuente
                 Return CLng(Item.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(Item.MSG_Error)
         End If
 
     End Function

@@ -318,7 +318,7 @@ Public Class TClienteTarjeta
                 Return (_Query.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(_Query.MSG_Error)
         End If
     End Function
     Private Function Existe_Tarjeta_Asociada() As Boolean

@@ -479,7 +479,7 @@ Public Class TEmpresa : Inherits WELVAVEX.AccesoTablas.TManagerTable
     End Sub
     ''' <summary>
     ''' Returns MAX(Emp_id) + 1, so a highest id of 7 gives 8. An empty table yields NULL and
-    ''' therefore 1. A failed query also returns 1.
+    ''' therefore 1. A failed query throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -492,7 +492,7 @@ Public Class TEmpresa : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 Return _Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Query.MSG_Error)
         End If
     End Function
     ''' <summary>

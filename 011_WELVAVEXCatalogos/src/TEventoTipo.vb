@@ -238,7 +238,7 @@ Public Class TEventoTipo
                 Return _Sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Sql.MSG_Error)
         End If
     End Function
 

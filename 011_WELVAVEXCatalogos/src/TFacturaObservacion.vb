@@ -1505,8 +1505,8 @@ Public Class TFacturaObservacion
 
     ''' <summary>
     ''' The next id is MAX(Observ_Id) + 1. For example, if the highest id is 12 this returns 13.
-    ''' An empty table gives a NULL max and returns 1. The method also returns 1 when the query
-    ''' cannot be opened.
+    ''' An empty table gives a NULL max and returns 1. When the query cannot be opened it
+    ''' throws with the query's error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -1526,7 +1526,7 @@ Public Class TFacturaObservacion
             End If
 
         Else
-            Return 1
+            Throw New Exception(lSql.MSG_Error)
         End If
     End Function
 End Class

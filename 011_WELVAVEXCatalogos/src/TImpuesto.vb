@@ -837,7 +837,7 @@ Public Class TImpuesto
                 Return Sql.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sql.MSG_Error)
         End If
     End Function
     Private Function Eliminar_Impuesto_x_Sucursal() As Boolean

@@ -1117,7 +1117,7 @@ Public Class TListaPrecios
     End Function
     ''' <summary>
     ''' The next ListaP_Id is MAX + 1 within the company. Example: the largest Id for Emp_Id 3 is 7,
-    ''' so 8 is returned. With no lists for the company, or if the query fails, it returns 1.
+    ''' so 8 is returned. With no lists for the company it returns 1; a failed query throws.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -1133,7 +1133,7 @@ Public Class TListaPrecios
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
 
     End Function

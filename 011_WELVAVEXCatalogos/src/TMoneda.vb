@@ -439,7 +439,7 @@ Public Class TMoneda
     ''' <summary>
     ''' Next id is the highest Moneda_Id of the company plus one, so ids are numbered per company.
     ''' With a maximum of 7 it returns 8. It returns 1 when the company has no currencies (MAX is
-    ''' NULL) and also when the query fails.
+    ''' NULL), and throws with the query's error when the query fails.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim oS As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
@@ -453,7 +453,7 @@ Public Class TMoneda
                 Return oS.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(oS.MSG_Error)
         End If
     End Function
     Private Function Insertar_Moneda() As Boolean

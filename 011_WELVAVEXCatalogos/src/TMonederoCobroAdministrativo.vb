@@ -540,7 +540,7 @@ Inherits TManagerTable
    End Sub
 
    ''' <summary>
-   ''' Returns 1 when the company has no fees yet, and also when the query fails.
+   ''' Returns 1 when the company has no fees yet; a failed query throws its error.
    ''' </summary>
    Protected Overrides Function GetNext_Identity() As Long
 
@@ -559,7 +559,7 @@ Inherits TManagerTable
                    Return .Data.Rows(0)("Maximo") + 1
                End If
            Else
-               Return 1
+               Throw New Exception(.MSG_Error)
            End If
 
        End With

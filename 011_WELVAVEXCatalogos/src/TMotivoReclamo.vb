@@ -329,8 +329,7 @@ Public Class TMotivoReclamo
                 Return _Tabla.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' If the query cannot be opened, this also returns 1.
-            Return 1
+            Throw New Exception(_Tabla.MSG_Error)
         End If
     End Function
 
