@@ -560,14 +560,14 @@ Public Class TAjuste : Inherits TManagerTable
 
             If .Open Then
                 ' MAX over no rows is null, so the first adjustment of a warehouse gets 1. An
-                ' existing maximum of 41 gives 42. A failed query also returns 1.
+                ' existing maximum of 41 gives 42.
                 If IsDBNull(qQuery.Data.Rows(0).Item("Maximo")) Then
                     Return 1
                 Else
                     Return (qQuery.Data.Rows(0).Item("Maximo") + 1)
                 End If
             Else
-                Return 1
+                Throw New Exception(qQuery.MSG_Error)
             End If
         End With
     End Function

@@ -468,7 +468,7 @@ Public Class TAjusteCosto
     ''' The next id is one more than the highest Ajuste_Id for this company and branch, taken over
     ''' both the live and the history header tables, so an applied adjustment's number is not handed
     ''' out again. For example, a live max of 7 and a history max of 12 give 13. With no rows in
-    ''' either table the result is 1. If the first query fails it returns 1 at once. If only the
+    ''' either table the result is 1. If only the
     ''' history query fails, that side stays at 1 and the live value wins.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -503,7 +503,7 @@ Public Class TAjusteCosto
                 Return maximo_historico
             End If
         Else
-            Return 1
+            Throw New Exception(query.MSG_Error)
         End If
 
     End Function

@@ -590,8 +590,7 @@ Public Class TBoletaCEDI
 	''' <summary>
 	''' The next Boleta_Id is one more than the highest id in either the live or the history table
 	''' for the same Emp/Suc/Bodega, so ids moved to history are not reused. For example, a live max
-	''' of 7 and a history max of 12 gives 13. When both tables are empty the result is 1, and it is
-	''' also 1 if the first query fails to open.
+	''' of 7 and a history max of 12 gives 13. When both tables are empty the result is 1.
 	''' </summary>
 	Protected Overrides Function GetNext_Identity() As Long
 		Dim Boleta_Id As Long = 1
@@ -629,7 +628,7 @@ Public Class TBoletaCEDI
 				Return Boleta_Id_Hits
 			End If
 		Else
-			Return 1
+			Throw New Exception(qmax.MSG_Error)
 		End If
 
 	End Function

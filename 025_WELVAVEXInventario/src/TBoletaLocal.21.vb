@@ -255,7 +255,7 @@ Partial Public Class TBoletaLocal
         _SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
         _SQL.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
-        ' If the first query fails, the result is 1. Empty tables also give 1.
+        ' Empty tables give 1.
         If _SQL.Open Then
             If Not IsDBNull(_SQL.Data.Rows(0).Item("Maximo")) Then
                 _Next_Boleta_Id = _SQL.Data.Rows(0).Item("Maximo") + 1
@@ -283,7 +283,7 @@ Partial Public Class TBoletaLocal
             End If
 
         Else
-            GetNext_Identity = 1
+            Throw New Exception(_SQL.MSG_Error)
         End If
 
     End Function

@@ -315,7 +315,6 @@ Public Class TCalculoFactura : Inherits TManagerTable
     ''' <summary>
     ''' Invoice numbers count up within one company, branch and calculation, not across the table.
     ''' Example: existing ids 1, 2 and 5 give 6. With no invoices, MAX is null and the result is 1.
-    ''' A failed query also gives 1.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Consulta As New TQuery(_Transaccion.Conexion)
@@ -335,7 +334,7 @@ Public Class TCalculoFactura : Inherits TManagerTable
                 Return Consulta.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Consulta.MSG_Error)
         End If
     End Function
 

@@ -398,7 +398,7 @@ Public Class TCalculoFactura_Locales
 
     ''' <summary>
     ''' The next id is the highest Factura_id within the company, branch and slip, plus 1. It is
-    ''' 1 when the slip has no invoices (MAX gives NULL) and also when the query fails.
+    ''' 1 when the slip has no invoices (MAX gives NULL).
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Qry As TQuery
@@ -420,7 +420,7 @@ Public Class TCalculoFactura_Locales
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -574,7 +574,7 @@ Public Class TCategoriaConteo
     ''' <summary>
     ''' The next id is the highest Categoria_Conteo_id for the company and branch, plus 1. It is not
     ''' counted per warehouse. For example, if the highest is 41, the next id is 42. With no counts
-    ''' yet, MAX is null and 1 is returned. 1 is also returned when the query cannot be opened.
+    ''' yet, MAX is null and 1 is returned.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -596,7 +596,7 @@ Public Class TCategoriaConteo
                     Return .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

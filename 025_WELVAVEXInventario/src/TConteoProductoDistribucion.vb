@@ -752,7 +752,7 @@ Public Class TConteoProductoDistribucion
 
     ''' <summary>
     ''' Numbers sub-counts within one main count as the current maximum plus 1. For example,
-    ''' existing ids 1, 2 and 3 give 4, and none gives 1. A failed query also gives 1.
+    ''' existing ids 1, 2 and 3 give 4, and none gives 1.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Q As New TQuery(Me._Transaccion.Conexion)
@@ -770,7 +770,7 @@ Public Class TConteoProductoDistribucion
                 Return Q.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Q.MSG_Error)
         End If
     End Function
 

@@ -153,8 +153,7 @@ Public Class TDepositoRetiro
 
 	''' <summary>
 	''' The next number is the highest Deposito_Id of the company plus one, across all branches,
-	''' e.g. a highest value of 41 gives 42. It returns 1 both when the company has no deposits and
-	''' when the query fails to open.
+	''' e.g. a highest value of 41 gives 42. It returns 1 when the company has no deposits.
 	''' </summary>
 	Protected Overrides Function GetNext_Identity() As Long
 		Dim oData As TQuery = New TQuery(_Transaccion.Conexion)
@@ -171,7 +170,7 @@ Public Class TDepositoRetiro
 				Return CType(oData.Data.Rows(0)("Maximo") + 1, Long)
 			End If
 		Else
-			Return 1
+			Throw New Exception(oData.MSG_Error)
 		End If
 	End Function
 

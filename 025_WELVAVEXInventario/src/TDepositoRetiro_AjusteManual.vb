@@ -131,8 +131,7 @@ Public Class TDepositoRetiro_AjusteManual
                 Return pSql.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' If the query fails to open, this also returns 1.
-            Return 1
+            Throw New Exception(pSql.MSG_Error)
         End If
     End Function
 

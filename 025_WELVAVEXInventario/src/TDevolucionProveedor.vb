@@ -550,8 +550,7 @@ Public Class TDevolucionProveedor
     ''' <summary>
     ''' Next number is MAX(Devolucion_Id) + 1 within one Emp_Id, Suc_Id and Bodega_Id, so each
     ''' company, branch and warehouse has its own sequence. For example, with stored ids 1, 2 and 7
-    ''' the next is 8. With no rows, MAX is NULL and this returns 1. It also returns 1 when the
-    ''' query fails.
+    ''' the next is 8. With no rows, MAX is NULL and this returns 1.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         '*** Consulta el Maximo
@@ -572,7 +571,7 @@ Public Class TDevolucionProveedor
                 Return CLng(MaxQ.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(MaxQ.MSG_Error)
         End If
 
     End Function

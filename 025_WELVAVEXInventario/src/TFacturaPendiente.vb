@@ -192,7 +192,7 @@ Public Class TFacturaPendiente
 
     ''' <summary>
     ''' The next Pendiente_Id is MAX + 1 within the company. For example, a max of 41 gives 42. An
-    ''' empty table (MAX is NULL) or a failed query gives 1.
+    ''' empty table (MAX is NULL) gives 1.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim oData As New TQuery(_Transaccion.Conexion)
@@ -208,7 +208,7 @@ Public Class TFacturaPendiente
                 Return oData.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(oData.MSG_Error)
         End If
     End Function
 

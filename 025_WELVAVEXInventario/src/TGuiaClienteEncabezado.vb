@@ -915,7 +915,7 @@ Public Class TGuiaClienteEncabezado
                 Return _Qry.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_Qry.MSG_Error)
         End If
     End Function
 

@@ -271,8 +271,7 @@ Public Class TInvEnvioEmpaque
                 If IsDBNull(.Data.Rows(0).Item("Maximo")) Then Return 1
                 Return .Data.Rows(0).Item("Maximo") + 1
             Else
-                ' If the query fails to open, numbering also falls back to 1.
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

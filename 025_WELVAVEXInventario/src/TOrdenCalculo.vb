@@ -809,8 +809,7 @@ Public Class TOrdenCalculo
                     GetNext_Identity = .Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' A failed query also yields 1, and nothing is written to _MsgError.
-                GetNext_Identity = 1
+                Throw New Exception(.MSG_Error)
             End If
 
         End With

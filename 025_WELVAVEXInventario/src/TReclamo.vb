@@ -692,8 +692,7 @@ Public Class TReclamo
     End Sub
 
     ''' <summary>
-    ''' Next claim number for the company is max+1. It returns 1 when the company has none or
-    ''' the query fails.
+    ''' Next claim number for the company is max+1. It returns 1 when the company has none.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Maximo As New TQuery(_Transaccion.Conexion)
@@ -708,7 +707,7 @@ Public Class TReclamo
                     Return .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
@@ -751,7 +750,7 @@ Public Class TReclamo
                     Return .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -720,7 +720,7 @@ Public Class TGuiaTransportistaEncabezado
                 Return Selec.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Selec.MSG_Error)
         End If
     End Function
 

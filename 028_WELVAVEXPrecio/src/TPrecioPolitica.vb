@@ -588,7 +588,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
     ' Devuelve un entero largo con la proxima clave sugerida
     Protected Overrides Function GetNext_Identity() As Long
         ' Next key within the current company: MAX(Politica_Id) + 1, or 1 when the company has no
-        ' rows (MAX gives DBNull). A failed query also yields 1.
+        ' rows (MAX gives DBNull).
         Dim cmd As New TQuery(_Transaccion.Conexion)
         cmd.Selected(New TMax(New TField("A", "Politica_Id"), "Maximo"))
         cmd.From(New TFrom("Precio_Politica", "A", True))
@@ -601,7 +601,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
                 GetNext_Identity = cmd.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            GetNext_Identity = 1
+            Throw New Exception(cmd.MSG_Error)
         End If
     End Function
     ''' <summary>
@@ -620,7 +620,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
                 GetNext_Orden = cmd.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            GetNext_Orden = 1
+            Throw New Exception(cmd.MSG_Error)
         End If
     End Function
 

@@ -25,7 +25,7 @@ Public Class TPrecioTipoArticuloXProveedorOrden
 #Region " Funciones "
     ''' <summary>
     ''' Next rank for the company and type in Col is the highest rank plus one. Example: ranks 1, 2
-    ''' and 3 give 4. No rows yields 1, and a failed query also yields 1.
+    ''' and 3 give 4. No rows yields 1.
     ''' </summary>
     Public Function GetNext_Identity_Unitario() As Long
         Dim SQL As New TQuery(_Transaccion.Conexion)
@@ -41,7 +41,7 @@ Public Class TPrecioTipoArticuloXProveedorOrden
                 Return SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
     End Function
 

@@ -245,8 +245,7 @@ Public Class TTipoRedondeo
         Return CLng(mQuery.Data.Rows(0).Item("Maximo") + 1)
       End If
     Else
-      ' A failed query also yields 1.
-      Return 1
+      Throw New Exception(mQuery.MSG_Error)
     End If
   End Function
 

@@ -307,7 +307,7 @@ Public Class TPrecioArticuloImportacioncosto
             If IsDBNull(MySql.Data.Rows(0).Item("Maximo")) Then Return 1
             Return MySql.Data.Rows(0).Item("Maximo") + 1
         Else
-            Return 1
+            Throw New Exception(MySql.MSG_Error)
         End If
     End Function
 
