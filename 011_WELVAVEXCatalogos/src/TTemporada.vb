@@ -317,6 +317,7 @@ Public Class TTemporada : Inherits TManagerTable
                 _MsgError = Art.MSG_Error
                 Return False
             End If
+            _Transaccion.BeginTransaction()
             Dim ldel As New TDelete(_Transaccion.Conexion)
 
             ldel.Table = "Articulo_x_Temporada"
@@ -326,6 +327,7 @@ Public Class TTemporada : Inherits TManagerTable
             If Not ldel.Execute Then
                 Save_Msg(Me, ldel.MSG_Error, "SalvarTemporadasXArticulo")
                 _MsgError = ldel.MSG_Error
+                _Transaccion.Rollback()
                 Return False
             End If
 
@@ -341,6 +343,7 @@ Public Class TTemporada : Inherits TManagerTable
                 If Not ldel.Execute Then
                     Save_Msg(Me, ldel.MSG_Error, "SalvarTemporadasXArticulo")
                     _MsgError = ldel.MSG_Error
+                    _Transaccion.Rollback()
                     Return False
                 End If
             End If
@@ -356,6 +359,7 @@ Public Class TTemporada : Inherits TManagerTable
                     LxTobrar.Col.Articulo_Id = Art.Col.Articulo_Id
                     If Not LxTobrar.Insert Then
                         _MsgError = LxTobrar.MSG_Error
+                        _Transaccion.Rollback()
                         Return False
                     End If
                     If Trim(Art.Col.Codigo_Hijo) <> "" Then
@@ -365,15 +369,19 @@ Public Class TTemporada : Inherits TManagerTable
                         LxTobrar.Col.Articulo_Id = Art.Col.Codigo_Hijo
                         If Not LxTobrar.Insert Then
                             _MsgError = LxTobrar.MSG_Error
+                            _Transaccion.Rollback()
                             Return False
                         End If
                     End If
                 End If
             Next
+            _Transaccion.Commit()
             Return True
 
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
