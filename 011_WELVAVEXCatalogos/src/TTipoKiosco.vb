@@ -36,6 +36,7 @@ Public Class TTipoKiosco
 
             _Cols.Kiosco_Tipo_Id = GetNext_Identity()
             Sql.Table = "Kiosco_Tipo"
+            Sql.Into("Kiosco_Tipo_Id", New TValue(_Cols.Kiosco_Tipo_Id))
             Sql.Into("Kiosco_Tipo_Nombre", New TValue(_Cols.Kiosco_Tipo_Nombre))
             ' Stamps the local time of this machine as the last update; Modify does the same.
             Sql.Into("Kiosco_Tipo_Fecha_Ult_Actualizacion", New TValue(Now()))
@@ -138,7 +139,7 @@ Public Class TTipoKiosco
             Sql.Selected(New TField("A", "Kiosco_Tipo_Nombre"))
             Sql.Selected(New TField("A", "Kiosco_Tipo_Fecha_Ult_Actualizacion"))
             Sql.From(New TFrom("Kiosco_Tipo", "A", True))
-            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Kiosco_Tipo_Id))
+            Sql.Where(New TField("Kiosco_Tipo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Kiosco_Tipo_Id))
 
             If Sql.Open Then
 
@@ -283,7 +284,6 @@ Public Class TTipoKiosco
 
         Sql.Selected(New TMax(New TField("A", "Kiosco_Tipo_Id"), "Maximo"))
         Sql.From(New TFrom("Kiosco_Tipo", "A", True))
-        Sql.Where(New TField("Kiosco_Tipo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Kiosco_Tipo_Id))
 
         If Sql.Open Then
             If IsDBNull(Sql.Data.Rows(0).Item("Maximo")) Then
