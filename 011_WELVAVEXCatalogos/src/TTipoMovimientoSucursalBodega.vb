@@ -69,6 +69,9 @@ Public Class TTipoMovimientoSucursalBodega
             Upd.SetValue("Tipo_Movimiento_Fec_Actualizacion", New TValue(Now))
             Upd.SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
             Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Upd.Where(New TField("Tipo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_Id))
+            Upd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Upd.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
             If Upd.Execute() Then Return True
             Save_Msg(Me, Upd.MSG_Error, "Modify")
             _MsgError = Upd.MSG_Error
@@ -642,6 +645,6 @@ Public Class TTipoMovimientoSucursalBodega
                 Return Sel.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(Sel.MSG_Error)
     End Function
 End Class
