@@ -230,15 +230,12 @@ Public Class TTipoSucursal
                     Clear()
                     _Data.Tables.Add(LstKey.Data)
                     With _Data.Tables(0).Rows(0)
-                        ' The first Suc_Id is stored in Col.TipoSucursal_Id. After this call, Col
-                        ' holds a branch number or 0, not the type key.
-                        _Cols.TipoSucursal_Id = .Item("Suc_Id")
-                        Return _Cols.TipoSucursal_Id
+                        ' The first Suc_Id is returned. Col keeps the type key.
+                        Return .Item("Suc_Id")
                     End With
                 Else
-                    _Cols.TipoSucursal_Id = 0
                     _MsgError = "No hay datos"
-                    Return _Cols.TipoSucursal_Id
+                    Return 0
                 End If
             Else
                 Save_Msg(Me, LstKey.MSG_Error, "ListKey")
