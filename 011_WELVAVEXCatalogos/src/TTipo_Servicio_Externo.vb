@@ -46,6 +46,8 @@ Public Class TTipo_Servicio_Externo
             If oSQL.Execute Then
                 Return True
             Else
+                Save_Msg(Me, oSQL.MSG_Error, "Insert")
+                _MsgError = oSQL.MSG_Error
                 Return False
             End If
         Catch ex As Exception
