@@ -2202,7 +2202,7 @@ CREATE TABLE PV_Transferencia_Bancaria_Control (
     Usuario_Id_Factura int NULL,
     Transferencia_Fecha_Facturacion datetime NULL,
     Consecutivo int NULL,
-    Id int NULL,
+    Id uniqueidentifier NULL,
     Suc_Id int NULL,
     Venta_Id int NULL,
     CC_Id int NULL,

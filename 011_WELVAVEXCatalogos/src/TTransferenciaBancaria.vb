@@ -39,8 +39,36 @@ Public Class TTransferenciaBancaria
             Dim Inst As New TInsert(_Transaccion.Conexion)
             Inst.Table = "PV_Transferencia_Bancaria_Control"
             Inst.Into("Emp_Id", New TValue(_Cols.Emp_Id))
+            Inst.Into("Id", New TValue(_Cols.Id.ToString))
+            Inst.Into("Consecutivo", New TValue(_Cols.Consecutivo))
+            Inst.Into("Suc_Id", New TValue(_Cols.Suc_Id))
+            Inst.Into("Venta_Id", New TValue(_Cols.Venta_Id))
+            Inst.Into("CC_Id", New TValue(_Cols.CC_Id))
+            Inst.Into("Orden_Id", New TValue(_Cols.Orden_Id))
+            Inst.Into("Socio_Nombre", New TValue(_Cols.Socio_Nombre))
+            Inst.Into("Socio_Correo", New TValue(_Cols.Socio_Correo))
+            Inst.Into("Socio_Telefono", New TValue(_Cols.Socio_Telefono))
+            Inst.Into("Banco_Id", New TValue(_Cols.Banco_Id))
+            Inst.Into("Cuenta_Id", New TValue(_Cols.Cuenta_Id))
+            Inst.Into("Cuenta_Numero", New TValue(_Cols.Cuenta_Numero))
+            Inst.Into("Transferencia_Numero", New TValue(_Cols.Transferencia_Numero))
+            Inst.Into("Moneda_Id", New TValue(_Cols.Moneda_Id))
+            Inst.Into("Transferencia_Total", New TValue(_Cols.Transferencia_Total))
+            Inst.Into("Transferencia_Total_Moneda", New TValue(_Cols.Transferencia_Total_Moneda))
+            Inst.Into("Transferencia_Total_Tipo_Cambio", New TValue(_Cols.Transferencia_Total_Tipo_Cambio))
+            If _Cols.Comprobante IsNot Nothing Then Inst.Into("Transferencia_Comprobante", New TField("@Imagen"))
+            Inst.Into("Transferencia_Fecha", New TValue(_Cols.Transferencia_Fecha))
+            Inst.Into("Transferencia_Estado", New TValue(_Cols.Transferencia_Estado))
+            Inst.Into("Usuario_Id_Aplica", New TValue(_Cols.Usuario_Id_Aplica))
+            Inst.Into("Usuario_Id_Factura", New TValue(_Cols.Usuario_Id_Factura))
+            Inst.Into("Usuario_Id_Rechaza", New TValue(_Cols.Usuario_Id_Rechaza))
+            Inst.Into("TipoDoc_Id_Ref", New TValue(_Cols.TipoDoc_Id_Ref))
+            Inst.Into("Suc_Id_Ref", New TValue(_Cols.Suc_Id_Ref))
+            Inst.Into("Caja_Id_Ref", New TValue(_Cols.Caja_Id_Ref))
+            Inst.Into("Factura_Id_Ref", New TValue(_Cols.Factura_Id_Ref))
+            Inst.Into("Cierre_Id", New TValue(_Cols.Cierre_Id))
 
-            If Not Inst.Execute Then
+            If Not Inst.ExecuteImagen(_Cols.Comprobante) Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Inst.MSG_Error, "Insert")
                 _MsgError = Inst.MSG_Error
                 Return False
@@ -229,9 +257,9 @@ Public Class TTransferenciaBancaria
             FromBco.Where(New TField("A", "Banco_id"), OperadoresFiltros.Igual, New TField("B", "Banco_id"))
             FromBco.Where(New TField("A", "Cuenta_Id"), OperadoresFiltros.Igual, New TField("B", "Cuenta_Id"))
 
-            Dim FromB As New TJoin(TTipoJoin.InnerJoin, "Banco_Cuenta_Deposito", "C")
-            FromB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
-            FromB.Where(New TField("A", "Banco_id"), OperadoresFiltros.Igual, New TField("B", "Banco_id"))
+            Dim FromB As New TJoin(TTipoJoin.InnerJoin, "Banco", "C")
+            FromB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            FromB.Where(New TField("B", "Banco_id"), OperadoresFiltros.Igual, New TField("C", "Banco_id"))
 
             Dim SQL As New TQuery(_Transaccion.Conexion)
             SQL.Selected(New TField("A", "Transferencia_Fecha", "Fecha"))
@@ -242,7 +270,7 @@ Public Class TTransferenciaBancaria
             SQL.Selected(New TField("A", "Transferencia_Comprobante", "Comprobante"))
             ' Status codes outside PE, FA, RE and AP, including NULL, are shown as FACTURADO.
             SQL.Selected(New TField("", "Case when A.Transferencia_Estado='PE' then 'PENDIENTE' when A.Transferencia_Estado='FA' then 'FACTURADO'  when A.Transferencia_Estado='RE' then 'RECHAZADO' when A.Transferencia_Estado='AP' then 'APLICADO' ELSE 'FACTURADO' END ", "Estado"))
-            SQL.Selected(New TField("A", "Transferencia_Total", "Comprobante"))
+            SQL.Selected(New TField("A", "Transferencia_Total", "Monto"))
             SQL.From(New TFrom("PV_Transferencia_Bancaria_Control", "A"))
             SQL.From(FromBco)
             SQL.From(FromB)
