@@ -51,7 +51,7 @@ Public Class TUnidad
             If _QInsert.Execute Then
                 ' Clearing runs only after the insert succeeds and only when the new unit is the
                 ' default.
-                If Me._Cols.Unidad_Default Then Limpiar_Unidad_Default()
+                If Me._Cols.Unidad_Default AndAlso Not Limpiar_Unidad_Default() Then Return False
                 Return True
             Else
                 MENSAJES.Save_Msg(Me, _QInsert.MSG_Error, "Insert")
@@ -84,7 +84,7 @@ Public Class TUnidad
             If _QUpdate.Execute Then
                 ' Only setting the flag clears the others. Unsetting it does not promote another
                 ' unit, so a type can be left with no default.
-                If Me._Cols.Unidad_Default Then Limpiar_Unidad_Default()
+                If Me._Cols.Unidad_Default AndAlso Not Limpiar_Unidad_Default() Then Return False
                 Return True
             Else
                 MENSAJES.Save_Msg(Me, _QUpdate.MSG_Error, "Modify")
@@ -464,9 +464,9 @@ Public Class TUnidad
 
             ' A failing step is turned into an exception so that control reaches the catch block
             ' and RollBack runs.
-            If Not Me.Eliminar_Conversiones_Actuales() Then Throw New Exception
+            If Not Me.Eliminar_Conversiones_Actuales() Then Throw New Exception(Me._MsgError)
 
-            If Not Me.Insertar_Conversion() Then Throw New Exception
+            If Not Me.Insertar_Conversion() Then Throw New Exception(Me._MsgError)
 
             Me._Transaccion.Commit()
 
