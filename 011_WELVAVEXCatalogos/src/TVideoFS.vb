@@ -51,6 +51,7 @@ Public Class TVideoFS
                 If Not lUpdate.Execute Then
                     Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, lUpdate.MSG_Error, "Modify")
                     _MsgError = lUpdate.MSG_Error
+                    Return False
                 End If
 
                 'Actualizar video
@@ -69,6 +70,8 @@ Public Class TVideoFS
                 End Using
 
                 _Transaccion.Conexion.Close()
+            Else
+                Return False
             End If
 
             ' Consecutivo is read back as the company's highest value in Video_FS.
@@ -111,6 +114,8 @@ Public Class TVideoFS
                     _Cols.Nombre = .Item("Nombre")
 
                 End With
+            Else
+                Throw New Exception(lQuery.MSG_Error)
             End If
 
             Return True
@@ -151,6 +156,8 @@ Public Class TVideoFS
             If Not lActualizar.Execute Then
                 Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, lActualizar.MSG_Error, "Modify")
                 _MsgError = lActualizar.MSG_Error
+                _Transaccion.RollBack()
+                Return False
             End If
 
             'Eliminar video
