@@ -61,7 +61,7 @@ Public Class TVideoKioscoFS
             oData.From(New TFrom("Kiosco_Video_FS", "A", True))
             ' The filter is on Consecutivo alone, with no Kiosco_Id condition.
             oData.Where(New TField("A", "Consecutivo"), OperadoresFiltros.EqualTo, New TValue(_Cols.Consecutivo))
-            ' If Open fails, the method still returns True and _Cols keeps whatever it held
+            ' If Open fails, the method returns False and _Cols keeps whatever it held
             ' before.
             If oData.Open Then
                 _Eof = False
@@ -76,6 +76,8 @@ Public Class TVideoKioscoFS
                 _Cols.Video = orow("Video")
                 _Cols.Nombre = CStr(orow("Video_Nombre"))
                 orow = Nothing
+            Else
+                Throw New Exception(oData.MSG_Error)
             End If
             Return True
         Catch ex As Exception
@@ -157,9 +159,9 @@ Public Class TVideoKioscoFS
     ''' </summary>
     Public Function Actualizar() As Boolean
         Try
-            ' If the check returns False, nothing is updated and the method still returns
-            ' True.
-            If ExisteVideoNombre(_Cols.Kiosco_Id, _Cols.Consecutivo, _Cols.Nombre) Then
+            ' If another video of the kiosk has this name, nothing is updated and the method
+            ' returns False.
+            If Not ExisteVideoNombre(_Cols.Kiosco_Id, _Cols.Consecutivo, _Cols.Nombre) Then
                 Using conn As New System.Data.SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
                     Dim comando As New SqlCommand("UPDATE [dbo].[Kiosco_Video_FS] SET
                                                  [Kiosco_Id] = @Kiosco_Id,
@@ -175,6 +177,9 @@ Public Class TVideoKioscoFS
                     comando.ExecuteNonQuery()
                 End Using
                 _Transaccion.Conexion.Close()
+            Else
+                _MsgError = "Ya existe un video registrado con ese nombre."
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -188,7 +193,7 @@ Public Class TVideoKioscoFS
     ''' </summary>
     Public Function Actualizar_Video() As Boolean
         Try
-            If ExisteVideoNombre(_Cols.Kiosco_Id, _Cols.Consecutivo, _Cols.Nombre) Then
+            If Not ExisteVideoNombre(_Cols.Kiosco_Id, _Cols.Consecutivo, _Cols.Nombre) Then
                 Using conn As New System.Data.SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
                     Dim comando As New SqlCommand("UPDATE [dbo].[Kiosco_Video_FS] SET
                                                  [Video] = @Video,
@@ -205,6 +210,9 @@ Public Class TVideoKioscoFS
                     comando.ExecuteNonQuery()
                 End Using
                 _Transaccion.Conexion.Close()
+            Else
+                _MsgError = "Ya existe un video registrado con ese nombre."
+                Return False
             End If
             Return True
         Catch ex As Exception
@@ -264,10 +272,8 @@ Public Class TVideoKioscoFS
         End Try
     End Function
     ''' <summary>
-    ''' The query filters only on Consecutivo &lt;&gt; pConsecutivo; pKiosco_Id and pNombre are
-    ''' not used. The result is True when any other row exists in the table. For example, a
-    ''' table holding only the row being edited gives False. Errors are logged, and the method
-    ''' returns False.
+    ''' The result is True when another row (Consecutivo &lt;&gt; pConsecutivo) of kiosk
+    ''' pKiosco_Id has the name pNombre. Errors are logged, and the method returns False.
     ''' </summary>
     Public Function ExisteVideoNombre(pKiosco_Id As Integer, pConsecutivo As Integer, pNombre As String) As Boolean
         Dim oSql As TQuery
@@ -277,6 +283,8 @@ Public Class TVideoKioscoFS
             oSql.Selected(New TField("A", "Consecutivo", "Consecutivo"))
             oSql.From(New TFrom("Kiosco_Video_FS", "A", True))
             oSql.Where(New TField("Consecutivo"), OperadoresFiltros.NotEqualTo, New TValue(pConsecutivo))
+            oSql.Where(New TField("Kiosco_Id"), OperadoresFiltros.EqualTo, New TValue(pKiosco_Id))
+            oSql.Where(New TField("Video_Nombre"), OperadoresFiltros.EqualTo, New TValue(pNombre))
             If oSql.Open Then
                 vExist = (oSql.Data.Rows.Count > 0)
             Else
