@@ -123,7 +123,7 @@ Public Class TVideoProgramaXSucursal
 
             'Ejecucion de TSQL
             If mTable.Execute Then
-                _Bitacora.Add("Video_Programa_x_Sucursal", mTable.SQL, _Cols.Emp_Id, _Cols.Suc_Id, 0, 0, "")
+                _Bitacora.Add("Video_Programa_x_Sucursal", mTable.SQL, _Cols.Emp_Id, _Cols.Programa_Id, 0, 0, "")
                 _Bitacora.Guardar()
 
                 ' Objeto para ejecutar TSQL
@@ -398,17 +398,17 @@ Public Class TVideoProgramaXSucursal
             _Cols.Programa_Id = CInt(.Item("Programa_Id"))
             _Cols.Suc_Id = CInt(.Item("Suc_Id"))
             _Cols.Video_Id = CInt(.Item("Video_Id"))
-            _Cols.Fecha_Inicio = CDate(IIf(Not IsDBNull(.Item("Video_Fecha_Inicio")), .Item("Video_Fecha_Inicio"), ""))
-            _Cols.Fecha_Final = CDate(IIf(Not IsDBNull(.Item("Video_Fecha_Final")), .Item("Video_Fecha_Final"), ""))
-            _Cols.Hora_Inicio = CDate(IIf(Not IsDBNull(.Item("Video_Hora_Inicio")), .Item("Video_Hora_Inicio"), ""))
-            _Cols.Hora_Final = CDate(IIf(Not IsDBNull(.Item("Video_Hora_Final")), .Item("Video_Hora_Final"), ""))
-            _Cols.Dia1 = CBool(IIf(Not IsDBNull(.Item("Video_Dia1")), .Item("Video_Dia1"), ""))
-            _Cols.Dia2 = CBool(IIf(Not IsDBNull(.Item("Video_Dia2")), .Item("Video_Dia2"), ""))
-            _Cols.Dia3 = CBool(IIf(Not IsDBNull(.Item("Video_Dia3")), .Item("Video_Dia3"), ""))
-            _Cols.Dia4 = CBool(IIf(Not IsDBNull(.Item("Video_Dia4")), .Item("Video_Dia4"), ""))
-            _Cols.Dia5 = CBool(IIf(Not IsDBNull(.Item("Video_Dia5")), .Item("Video_Dia5"), ""))
-            _Cols.Dia6 = CBool(IIf(Not IsDBNull(.Item("Video_Dia6")), .Item("Video_Dia6"), ""))
-            _Cols.Dia7 = CBool(IIf(Not IsDBNull(.Item("Video_Dia7")), .Item("Video_Dia7"), ""))
+            _Cols.Fecha_Inicio = CDate(IIf(Not IsDBNull(.Item("Video_Fecha_Inicio")), .Item("Video_Fecha_Inicio"), Nothing))
+            _Cols.Fecha_Final = CDate(IIf(Not IsDBNull(.Item("Video_Fecha_Final")), .Item("Video_Fecha_Final"), Nothing))
+            _Cols.Hora_Inicio = CDate(IIf(Not IsDBNull(.Item("Video_Hora_Inicio")), .Item("Video_Hora_Inicio"), Nothing))
+            _Cols.Hora_Final = CDate(IIf(Not IsDBNull(.Item("Video_Hora_Final")), .Item("Video_Hora_Final"), Nothing))
+            _Cols.Dia1 = CBool(IIf(Not IsDBNull(.Item("Video_Dia1")), .Item("Video_Dia1"), Nothing))
+            _Cols.Dia2 = CBool(IIf(Not IsDBNull(.Item("Video_Dia2")), .Item("Video_Dia2"), Nothing))
+            _Cols.Dia3 = CBool(IIf(Not IsDBNull(.Item("Video_Dia3")), .Item("Video_Dia3"), Nothing))
+            _Cols.Dia4 = CBool(IIf(Not IsDBNull(.Item("Video_Dia4")), .Item("Video_Dia4"), Nothing))
+            _Cols.Dia5 = CBool(IIf(Not IsDBNull(.Item("Video_Dia5")), .Item("Video_Dia5"), Nothing))
+            _Cols.Dia6 = CBool(IIf(Not IsDBNull(.Item("Video_Dia6")), .Item("Video_Dia6"), Nothing))
+            _Cols.Dia7 = CBool(IIf(Not IsDBNull(.Item("Video_Dia7")), .Item("Video_Dia7"), Nothing))
         End With
     End Sub
 
