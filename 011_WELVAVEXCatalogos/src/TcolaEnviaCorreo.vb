@@ -121,7 +121,7 @@ Public Class TColaEnviaCorreo
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
 
-            Me._Transaccion.Commit()
+            Me._Transaccion.Rollback()
             Return False
         End Try
     End Function
