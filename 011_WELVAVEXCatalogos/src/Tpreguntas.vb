@@ -293,9 +293,9 @@ Public Class TPreguntas
             Qy2.Selected(New TField("A", "Pregunta_id"))
             Qy2.Selected(New TField("A", "Pregunta_Descripcion"))
             Qy2.Selected(New TField("A", "Pregunta_Tipo"))
-            Qy1.Selected(New TField("A", "Pregunta_Activa"))
-            Qy1.Selected(New TField("A", "Pregunta_Fecha_Inicial"))
-            Qy1.Selected(New TField("A", "Pregunta_Fecha_Final"))
+            Qy2.Selected(New TField("A", "Pregunta_Activa"))
+            Qy2.Selected(New TField("A", "Pregunta_Fecha_Inicial"))
+            Qy2.Selected(New TField("A", "Pregunta_Fecha_Final"))
 
             Qy2.From(New TFrom("Preguntas", "A", True))
             Qy2.From(New TFrom("Preguntas_x_Sucursal", "B", True))
@@ -366,6 +366,8 @@ Public Class TPreguntas
                         End Try
                     Next
                 End If
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception
