@@ -40,7 +40,9 @@ Public Class TsckTarjeta_Autorizada
                         ' This runs before Detalle_Id is replaced below, so it marks as RE the row
                         ' whose Detalle_Id the caller supplied, and only then does the new row get
                         ' its own number.
-                        Modicar_TarjetaCancelacion()
+                        If Not Modicar_TarjetaCancelacion() Then
+                            Throw New Exception(_MsgError)
+                        End If
                     End If
 
                 Else
