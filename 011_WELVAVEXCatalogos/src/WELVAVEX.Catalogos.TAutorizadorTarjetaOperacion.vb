@@ -286,6 +286,7 @@ Public Class TAutorizadorTarjetaOperacion
             ' The neighbour has to be found before this row's position changes. Afterwards two
             ' rows would share OrdenNuevo, and the lookup could return this row itself.
             Dim autorizadorOut As TRegAutorizadorTarjetaOperacion = Me.ListKeyXOrden(OrdenNuevo)
+            If _Eof Then Return False
 
             ' _Cols still holds this operation's keys here, because ListKeyXOrden replaces _Data
             ' but only resets _Cols when no row matches.
@@ -323,6 +324,7 @@ Public Class TAutorizadorTarjetaOperacion
             Dim OrdenNuevo As Integer = OrdenActual + 1
 
             Dim autorizadorOut As TRegAutorizadorTarjetaOperacion = Me.ListKeyXOrden(OrdenNuevo)
+            If _Eof Then Return False
 
             Dim x As New TUpdate(_Transaccion.Conexion)
             x.Table = "Autorizador_Tarjeta_Operacion"
