@@ -52,13 +52,13 @@ Partial Public Class TDespacho
     End Function
 
     ''' <summary>
-    ''' The range is inclusive at both ends, so it checks pNumFacturas + 1 numbers after the
-    ''' register's current one. For example, Factura = 100 and pNumFacturas = 2 checks 101, 102 and
-    ''' 103. It stops at the first number already used by throwing, and nothing is returned when all
+    ''' The range is inclusive at both ends, so it checks pNumFacturas numbers after the
+    ''' register's current one. For example, Factura = 100 and pNumFacturas = 2 checks 101 and
+    ''' 102. It stops at the first number already used by throwing, and nothing is returned when all
     ''' are free.
     ''' </summary>
     Private Sub verificarNumerosFactura(pNumFacturas As Integer)
-        For cont = _Caja.Col.Factura + 1 To _Caja.Col.Factura + 1 + pNumFacturas
+        For cont = _Caja.Col.Factura + 1 To _Caja.Col.Factura + pNumFacturas
             If _Caja.ExistsTicketFactura(cont) Then
                 Throw New Exception("La factura número " & CStr(cont) & " ya existe")
             End If
