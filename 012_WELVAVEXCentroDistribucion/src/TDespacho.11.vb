@@ -125,7 +125,7 @@ Partial Public Class TDespacho
             Else
                 ' A failed update is turned into an exception, so the caller sees False with
                 ' _MsgError set.
-                Throw New Exception(_MsgError)
+                Throw New Exception(u.MSG_Error)
             End If
 
         Catch ex As Exception
@@ -243,12 +243,12 @@ Partial Public Class TDespacho
                     u.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(rw("Detalle_Id")))
 
                     If Not u.Execute Then
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(u.MSG_Error)
                     End If
 
                 Next
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(u.MSG_Error)
             End If
 
             Return True
