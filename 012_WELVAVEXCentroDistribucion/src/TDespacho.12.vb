@@ -47,10 +47,10 @@ Partial Public Class TDespacho
             mUpdate.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
 
             If mUpdate.Execute() = False Then
-                ' Throwing only jumps to the Catch, which copies the same text back into _MsgError
-                ' and returns False. Nothing here commits or rolls back, so statements that
+                ' Throwing only jumps to the Catch, which copies the update's own error text into
+                ' _MsgError and returns False. Nothing here commits or rolls back, so statements that
                 ' already ran on the connection stay as they are.
-                Throw New Exception(_MsgError)
+                Throw New Exception(mUpdate.MSG_Error)
             End If
 
             mUpdate.Clear()
