@@ -222,7 +222,7 @@ Partial Public Class TDespacho
 
             Else
 
-                Throw New Exception(_MsgError)
+                Throw New Exception(Qy.MSG_Error)
 
             End If
 
