@@ -38,9 +38,8 @@ Partial Public Class TDespacho
                     lVal = qM.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' If the query fails to open, numbering falls back to 1 without reporting an
-                ' error.
-                lVal = 1
+                ' If the query fails to open, the error is reported and nothing is inserted.
+                Throw New Exception(qM.MSG_Error)
             End If
 
             Dim sql As TInsert
