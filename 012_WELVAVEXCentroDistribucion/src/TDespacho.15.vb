@@ -226,9 +226,13 @@ Partial Public Class TDespacho
 				If mQSaldo.Data.Rows(0).Item("Disponible") > 0 Then
 					' Each passing call adds the pre-invoice total to the reservation again, so
 					' calling twice for one pre-invoice reserves it twice.
-					ActualizarSaldoPrefacturaCliente(pEmp_Id, CInt(mQSaldo.Data.Rows(0).Item("Cliente_Id")), CDbl(mQSaldo.Data.Rows(0).Item("SaldoPrefactura")))
-					' True is returned whatever the reservation update returned.
-					Return True
+					' True is returned only when the reservation update succeeds.
+					If ActualizarSaldoPrefacturaCliente(pEmp_Id, CInt(mQSaldo.Data.Rows(0).Item("Cliente_Id")), CDbl(mQSaldo.Data.Rows(0).Item("SaldoPrefactura"))) Then
+						Return True
+					Else
+						_MsgError = "No se pudo reservar el saldo de la prefactura"
+						Return False
+					End If
 				Else
 					_MsgError = "El cliente no tiene suficiente crédito"
 					Return False
