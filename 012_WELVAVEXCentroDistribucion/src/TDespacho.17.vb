@@ -520,7 +520,7 @@ Partial Public Class TDespacho
             'Asociar los datos de la resolucion con la que se va a facturar
             '----------------------------------------------------------------------------------------------------------------------------------------------------------------
             If Not _Caja.Obtener_Factura_Numero(_Subdocumento.Col.TipoConsecutivo) Then
-                Inicializar_Fact_Encabezado.Item("Factura_Numero") = 0
+                Throw New Exception("No se ha podido obtener el consecutivo de la Caja para generar la factura")
             Else
                 Inicializar_Fact_Encabezado.Item("Factura_Numero") = _Caja.Data.Tables.Item(0).Rows.Item(0)("Id")
             End If
