@@ -175,6 +175,12 @@ Partial Public Class TDespacho
     ''' </summary>
     Private Function Determina_Art_PreFactura_Articulo_Gasto(ByVal pGasto_id As Integer, ByVal pCantidad As Double, ByVal pPrecio As Double) As Boolean
         Try
+            ' The charged items of an expense do not depend on the item, so they are copied once
+            ' per invoice.
+            If _Factura.Articulo_Gasto.Select("Gasto_Id = " & pGasto_id.ToString() & " And Factura_Id = " & _Caja.Col.Factura.ToString()).Length > 0 Then
+                Return True
+            End If
+
             Dim _Query As TQuery = New TQuery(_Transaccion.Conexion)
 
             _Query.Selected(New TField("D", "Articulo_Id"))
