@@ -34,7 +34,7 @@ Partial Public Class TDespacho
                 ' Servicio Monto
                 _MontoServicio = (mFila.Item("Detalle_Monto") / pNumFacturas)
                 _ImpuestoServicio = (mFila.Item("Detalle_Impuesto") / pNumFacturas)
-                _ServicioMontoTotal = mFila.Item("Detalle_Impuesto")
+                _ServicioMontoTotal = _ImpuestoServicio
                 _TotalServicio = (mFila.Item("Detalle_Total") / pNumFacturas)
                 ' Servicio
                 mFilaNueva = _Factura.Servicios.NewRow
@@ -300,6 +300,9 @@ Partial Public Class TDespacho
         Catch ex As Exception
             _MsgError = ex.Message
             _Transaccion.Conexion.RollBack()
+            _FacturaSub.Rows.Clear()
+            _ArticuloFact.Rows.Clear()
+            Return False
         End Try
 
         ' The buffers are emptied after either commit or rollback, so the next invoice never
