@@ -16,7 +16,9 @@ Partial Public Class TDespacho
             Dim quotationMarksOpen As Boolean
 
             'CONTEOS ENTRADA
-            LlenarConteosEntrada(1)
+            If Not LlenarConteosEntrada(1) Then
+                Return Nothing
+            End If
             Dim ids_Conteos As String = Nothing
             Dim ids_Conteos_Finales As String = Nothing
             ' The counts table is filled by the LlenarConteosEntrada(1) call just above. It holds
@@ -114,8 +116,8 @@ Partial Public Class TDespacho
                         mDetalle_Lote.Data.TableName = "DetalleLotes"
                         Return mDetalle_Lote.Data
                     Else
-                        ' In this branch _Eof stays False even when no rows come back.
-                        _Eof = False
+                        ' In this branch _Eof is set to True when no rows come back.
+                        _Eof = True
                         mDetalle_Lote.Data.TableName = "DetalleLotes"
                         _MsgError = "No hay detalleLotes"
                         _Cols.Initialize()
@@ -165,7 +167,7 @@ Partial Public Class TDespacho
                     mDetalle_Lotes.Data.TableName = "DetalleLotes"
                     Return mDetalle_Lotes.Data
                 Else
-                    ' Only this query sets _Eof to True when the result is empty.
+                    ' This query also sets _Eof to True when the result is empty.
                     _Eof = True
                     _MsgError = "No hay detalle DetalleLotes"
                     _Cols.Initialize()
@@ -234,6 +236,7 @@ Partial Public Class TDespacho
                 Return True
             Else
                 Save_Msg(Me, qConteos.MSG_Error, "LlenarConteosEntrada")
+                _MsgError = qConteos.MSG_Error
                 Return False
             End If
         Catch ex As Exception
