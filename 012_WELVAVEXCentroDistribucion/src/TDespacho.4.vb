@@ -19,6 +19,8 @@ Partial Public Class TDespacho
 
                 _Param = oParam.Param
 
+            Else
+                Throw New Exception(oParam.MSG_Error)
             End If
 
             ' Parameters are keyed by company and CEDI_Id, so this flag is the distribution
@@ -114,7 +116,7 @@ Partial Public Class TDespacho
                         ' the procedure are left as they are.
                         If CType(row.Item("SubDoc_Tipo_Consecutivo"), String) = "NC" Then
                             _Factura_Electronica = New FacturacionElectronica.TFacturaElectronica(Me._Transaccion.Conexion)
-                            Dim resultado As FacturacionElectronica.WCF_FE.FacturaElectronicaResultado = _Factura_Electronica.Inserta_Factura_Electronica(_Devolucion.Col.Emp_Id, CInt(_Devolucion.Col.TipoDoc_id), _Cols.Suc_Id, _Devolucion.Col.Caja_Id, CInt(_Devolucion.Col.Factura_Id), "FACTCEDI")
+                            Dim resultado As FacturacionElectronica.WCF_FE.FacturaElectronicaResultado = _Factura_Electronica.Inserta_Factura_Electronica(_Devolucion.Col.Emp_Id, CInt(_Devolucion.Col.TipoDoc_id), _Devolucion.Col.Suc_Id, _Devolucion.Col.Caja_Id, CInt(_Devolucion.Col.Factura_Id), "FACTCEDI")
                             If IsNothing(resultado) = False Then
                                 ' A result with a non-empty error message counts as a failed send
                                 ' and goes to contingency like a missing result.
@@ -138,9 +140,12 @@ Partial Public Class TDespacho
                         End If
 
                     Catch ex As Exception
-                        ' If building or sending a note throws, the row is only queued and the
-                        ' loop moves on, so one failing note does not stop the rest.
+                        ' If building or sending a note throws, the row is queued and marked as
+                        ' contingency and the loop moves on, so one failing note does not stop the rest.
+                        MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
                         Insertar_Cola_FE(row)
+                        'Actualiza el estado de la factura electrónica en la factura a CN (Contingencia)
+                        Actualiza_Factura_Contingencia(row)
                     End Try
 
                 Next
