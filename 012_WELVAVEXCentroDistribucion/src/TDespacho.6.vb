@@ -330,6 +330,12 @@ Partial Public Class TDespacho
                             Throw New Exception(_MsgError)
                         End If
 
+                        If No_facturas = Num_fact_actual AndAlso Estatus_id > 0 Then
+                            If Not Insertar_Bitacora_Estatus(pPreFactura_id, Estatus_id, SubEstatus_id, EstatusDevolucion_id, Motivo_id, _Caja.Col.Caja_Id, _Caja.Col.Factura, pUsuario_id) Then
+                                Throw New Exception(_MsgError)
+                            End If
+                        End If
+
                         Entroencabezado = False
 
                     End If
@@ -343,7 +349,9 @@ Partial Public Class TDespacho
                         Distribuir_Servicios_Prefactura(Servicio, Servicio_Impuesto, No_facturas, Num_fact_actual, Fact_Encabezado)
                     End If
 
-                    If (_Factura.Data.Tables.Contains("Patrocinador")) Then
+                    If Contador = 0 Then
+                        Agregar_Prefactura_Cupones(pPreFactura_id, pTipoDoc)
+                    ElseIf (_Factura.Data.Tables.Contains("Patrocinador")) Then
                         _Factura.Data.Tables.Remove(_Factura.Data.Tables("Patrocinador"))
                     End If
 
