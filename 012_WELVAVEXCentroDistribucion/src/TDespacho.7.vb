@@ -78,7 +78,7 @@ Partial Public Class TDespacho
                     stInsert.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.MayorQue, New TValue(0))
                     stInsert.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.MayorQue, New TValue(0))
                     If Not stInsert.Execute() Then
-                        ResultError = stInsert.MSG_Error
+                        Throw New Exception(stInsert.MSG_Error)
                     End If
                 End If
 
