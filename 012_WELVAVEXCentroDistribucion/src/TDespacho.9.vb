@@ -131,6 +131,8 @@ Partial Public Class TDespacho
             End If
 
         End With
+
+        Return True
     End Function
 
     Private Function Construir_HTML(ByVal pTabla As DataTable) As String
@@ -251,10 +253,8 @@ Partial Public Class TDespacho
 
                             Case 3 'Pie de Factura
 
-                                ' Footer tags are replaced only when the list has a "|" after its
-                                ' first character, so a list holding one tag with no separator
-                                ' leaves this footer row as stored.
-                                If Fila.Item("Etiquetas").ToString.IndexOf("|") > 0 Then
+                                ' An empty tag list leaves this footer row as stored.
+                                If Fila.Item("Etiquetas").ToString <> "" Then
 
                                     Dim Palabras() As String = Fila.Item("Etiquetas").ToString.Split("|")
 
@@ -316,9 +316,9 @@ Partial Public Class TDespacho
             ' only from these fields.
             Dim Body As String = Construir_HTML(_DtDetalle)
 
-            Enviar_Email(Body, pEmp_Id, pSuc_Id)
+            If Body = "" Then Return False
 
-            Return True
+            Return Enviar_Email(Body, pEmp_Id, pSuc_Id)
         Catch ex As Exception
             _MsgError = ex.Message
             Return False
