@@ -60,8 +60,7 @@ Partial Public Class TDistribucion
 
                 For Each drDias As DataRow In _DtDatosDias.Rows
 
-                    ' When the scan fails, the article is skipped with no error, and the
-                    ' customer is still invoiced for the rest.
+                    ' When the scan fails, the distribution stops with an error.
                     If _ClsArticulo.ListScaneo(_Cols.Emp_id, _Cols.Suc_id, _Cols.Bodega_id, drDias("Articulo"), dr("Cliente"),
                                    drDias("Cantidad"), -1, -1, 0, "0", 0, 0L, 0L) Then
 
@@ -88,6 +87,9 @@ Partial Public Class TDistribucion
                                 Return False
                             End If
                         End If
+                    Else
+                        _MsgError = "Error al cargar el articulo " & drDias("Articulo").ToString() & " " & _MsgError
+                        Return False
                     End If
 
                 Next
@@ -126,7 +128,10 @@ Partial Public Class TDistribucion
                     Dim _ClsMonedaCambio As Object = New TMonedaCambio(_Transaccion.Conexion)
 
                     ' The rate is looked up again for every customer at the current time.
-                    _ClsMonedaCambio.Devuelve_Diferencial(_Cols.Emp_id, Now(), _ClsParamEmpresa.Param.Moneda_Dolar)
+                    If _ClsMonedaCambio.Devuelve_Diferencial(_Cols.Emp_id, Now(), _ClsParamEmpresa.Param.Moneda_Dolar) < 0 Then
+                        _MsgError = "Error al obtener el tipo de cambio " & _ClsMonedaCambio.MSG_Error
+                        Return False
+                    End If
                     _DblMonto = _ClsMonedaCambio.Col.Monto
 
                     ' Returning False stops at this customer. Customers before it have already
