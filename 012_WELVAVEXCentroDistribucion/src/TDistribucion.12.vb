@@ -49,7 +49,7 @@ Partial Public Class TDistribucion
 
                     Return mSp.Data
                 Else
-                    Return Nothing
+                    Throw New Exception(mSp.MSG_Error)
                 End If
             End If
         Catch mEx As Exception
@@ -183,6 +183,7 @@ Partial Public Class TDistribucion
             mJoin_Imp_Suc.Where(New TField("IA", "Emp_Id"), OperadoresFiltros.Igual, New TField("ISU", "Emp_Id"))
             mJoin_Imp_Suc.Where(New TField("IA", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("ISU", "Impuesto_Id"))
             mJoin_Imp_Suc.Where(New TField("ISU", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
+            mJoin_Imp_Suc.Where(New TField("ISU", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 
             Dim mSQL_ImpArt As New TQuery(_Transaccion.Conexion)
 
