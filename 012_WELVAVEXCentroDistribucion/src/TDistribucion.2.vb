@@ -33,7 +33,7 @@ Partial Public Class TDistribucion
                     ' Linea is an identity starting at 2, so the first copied row is numbered
                     ' 2 and the third is numbered 4. That number is what every message reports
                     ' as the row.
-                    cmd = New System.Data.SqlClient.SqlCommand("Create Table " & NombreTablaTemporal & " (Articulo_Id Varchar(25), Linea Int Identity(2,1))", conn)
+                    cmd = New System.Data.SqlClient.SqlCommand("Create Table " & NombreTablaTemporal & " (Articulo_Id Varchar(150), Linea Int Identity(2,1))", conn)
                     cmd.Connection.Open()
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
@@ -266,7 +266,10 @@ Partial Public Class TDistribucion
 
             ' Any flagged row means only the error list is returned. The load tables are built
             ' only when no row has an error.
-            If queryErrorData.Open() AndAlso queryErrorData.RowCount > 0 Then
+            If Not queryErrorData.Open() Then
+                Throw New Exception(queryErrorData.MSG_Error)
+            End If
+            If queryErrorData.RowCount > 0 Then
                 queryErrorData.Data.TableName = "Errores"
                 _Data.Tables.Add(queryErrorData.Data)
             Else
