@@ -112,8 +112,8 @@ Partial Public Class TDistribucion
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also returns 1 and no error is recorded.
-            Return 1
+            ' A failed query raises its error so no identity is guessed.
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
