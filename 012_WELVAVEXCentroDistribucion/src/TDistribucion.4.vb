@@ -4,17 +4,18 @@ Partial Public Class TDistribucion
 #Region "4. Obtener Informacion para Distribuir"
     '4-1. Devuelve todos los articulos con su cantidad pedida, para ser distribuidos
     Private Function Cargar_Articulos_Ext(pParam As AccesoTablas.ParamFilter, pCalculo_Id As Integer) As DataTable
+        Dim vSufijo As String = Guid.NewGuid().ToString("N")
+        Dim vTmpOrdenes As String = "Tmp_Ordenes_Detalle_" & vSufijo
+        Dim vTmpSum As String = "Tmp_Sum_Ordenes_Detalle_" & vSufijo
         Try
 
 
             ' These are regular tables, not # temporary ones, so they outlive each connection used
-            ' below. A run that failed before dropping them would otherwise make the Create Table
-            ' calls fail.
-            EliminaTablaTemp()
+            ' below. Each run uses its own table names, so runs at the same time do not share them.
 
             Using MyconsultaSQL As New System.Data.SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
                 Try
-                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Create Table Tmp_Ordenes_Detalle (Emp_Id Smallint,   Suc_Id Smallint,   Articulo_id Varchar(10),   Cantidad_Pedida Decimal (12,3) default 0,   Cantidad_Entrada Decimal (12,3) default 0,  Cantidad_Distribuir Decimal (12,3) default 0) ", MyconsultaSQL)
+                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Create Table " & vTmpOrdenes & " (Emp_Id Smallint,   Suc_Id Smallint,   Articulo_id Varchar(10),   Cantidad_Pedida Decimal (12,3) default 0,   Cantidad_Entrada Decimal (12,3) default 0,  Cantidad_Distribuir Decimal (12,3) default 0) ", MyconsultaSQL)
                     SQLCommand.Connection.Open()
                     SQLCommand.ExecuteNonQuery()
                     SQLCommand.Connection.Close()
@@ -25,7 +26,7 @@ Partial Public Class TDistribucion
 
             Using MyconsultaSQL As New System.Data.SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
                 Try
-                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Create Table Tmp_Sum_Ordenes_Detalle (Emp_Id Smallint,   Suc_Id Smallint,   Articulo_id Varchar(10),   Detalle_Cantidad Decimal (12,3) default 0,   Cantidad_Entrada Decimal (12,3) default 0,  Cantidad_Distribuir Decimal (12,3) default 0,   Detalle_Bonificacion Decimal (12,3) default 0) ", MyconsultaSQL)
+                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Create Table " & vTmpSum & " (Emp_Id Smallint,   Suc_Id Smallint,   Articulo_id Varchar(10),   Detalle_Cantidad Decimal (12,3) default 0,   Cantidad_Entrada Decimal (12,3) default 0,  Cantidad_Distribuir Decimal (12,3) default 0,   Detalle_Bonificacion Decimal (12,3) default 0) ", MyconsultaSQL)
                     SQLCommand.Connection.Open()
                     SQLCommand.ExecuteNonQuery()
                     SQLCommand.Connection.Close()
@@ -38,7 +39,7 @@ Partial Public Class TDistribucion
                 Try
                     ' Insert without a column list maps the procedure's result by position, so it
                     ' must return the six columns of Tmp_Ordenes_Detalle in their declared order.
-                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Insert Into Tmp_Ordenes_Detalle Exec dbo.Inv_Calculo_Exterior_Distribucion @Emp_Id, @Suc_Id, @Calculo_Id", MyconsultaSQL)
+                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Insert Into " & vTmpOrdenes & " Exec dbo.Inv_Calculo_Exterior_Distribucion @Emp_Id, @Suc_Id, @Calculo_Id", MyconsultaSQL)
                     SQLCommand.Parameters.AddWithValue("@Emp_Id", pParam.Empresa)
                     SQLCommand.Parameters.AddWithValue("@Suc_Id", pParam.Sucursal)
                     SQLCommand.Parameters.AddWithValue("@Calculo_Id", pCalculo_Id)
@@ -57,7 +58,7 @@ Partial Public Class TDistribucion
                     ' example, two rows of 2 and 3 with the same Cantidad_Entrada become one row
                     ' with Detalle_Cantidad 5. Different Cantidad_Entrada values give separate
                     ' rows.
-                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Insert  Into Tmp_Sum_Ordenes_Detalle (Emp_Id, Articulo_Id, Detalle_Cantidad, Cantidad_Entrada, Detalle_Bonificacion ) Select  A.Emp_Id, A.Articulo_Id, SUM(A.Cantidad_Distribuir) Detalle_Cantidad, A.Cantidad_Entrada, 0 Detalle_Bonificacion From    Tmp_Ordenes_Detalle A with(nolock) Group by A.Emp_Id, A.Articulo_Id, A.Cantidad_Entrada", MyconsultaSQL)
+                    Dim SQLCommand As New System.Data.SqlClient.SqlCommand("Insert  Into " & vTmpSum & " (Emp_Id, Articulo_Id, Detalle_Cantidad, Cantidad_Entrada, Detalle_Bonificacion ) Select  A.Emp_Id, A.Articulo_Id, SUM(A.Cantidad_Distribuir) Detalle_Cantidad, A.Cantidad_Entrada, 0 Detalle_Bonificacion From    " & vTmpOrdenes & " A with(nolock) Group by A.Emp_Id, A.Articulo_Id, A.Cantidad_Entrada", MyconsultaSQL)
                     SQLCommand.Connection.Open()
                     SQLCommand.ExecuteNonQuery()
                     SQLCommand.Connection.Close()
@@ -68,7 +69,7 @@ Partial Public Class TDistribucion
 
             ' B is joined on Emp_Id alone, because its Suc_Id is NULL and it carries no document
             ' key.
-            Dim vTmp As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, "Tmp_Sum_Ordenes_Detalle", "B", True)
+            Dim vTmp As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, vTmpSum, "B", True)
             vTmp.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
 
 
@@ -151,10 +152,9 @@ Partial Public Class TDistribucion
 
                 If .Open Then
                     .Data.TableName = "Articulos"
-                    ' On the error path the tables remain until the next call drops them at the
-                    ' start. Their names are fixed, so only one run at a time can use them per
-                    ' database.
-                    EliminaTablaTemp()
+                    ' On the error path the tables are dropped in the Catch below. Their names are
+                    ' unique per run, so several runs can use the same database at once.
+                    EliminaTablaTemp(vTmpOrdenes, vTmpSum)
                     Return .Data
                 Else
                     Throw New Exception("Cargar_Articulos_Ext: " & .MSG_Error)
@@ -166,6 +166,10 @@ Partial Public Class TDistribucion
             ' Callers get Nothing on any error and must read _MsgError for the reason.
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
+            Try
+                EliminaTablaTemp(vTmpOrdenes, vTmpSum)
+            Catch
+            End Try
             Return Nothing
         End Try
 
@@ -173,12 +177,12 @@ Partial Public Class TDistribucion
     ''' <summary>
     ''' Drops both working tables. The same connection is opened and closed twice, once per table.
     ''' </summary>
-    Private Function EliminaTablaTemp() As Boolean
+    Private Function EliminaTablaTemp(pTmpOrdenes As String, pTmpSum As String) As Boolean
 
         Using MyconsultaSQL As New System.Data.SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
             Try
                 ' The existence check matches any object type by name only.
-                Dim SQLCommand As New System.Data.SqlClient.SqlCommand("If Exists(Select O.Name From sys.Objects O Where O.Name = 'Tmp_Ordenes_Detalle') begin drop table Tmp_Ordenes_Detalle end", MyconsultaSQL)
+                Dim SQLCommand As New System.Data.SqlClient.SqlCommand("If Exists(Select O.Name From sys.Objects O Where O.Name = '" & pTmpOrdenes & "') begin drop table " & pTmpOrdenes & " end", MyconsultaSQL)
                 SQLCommand.Connection.Open()
                 SQLCommand.ExecuteNonQuery()
                 SQLCommand.Connection.Close()
@@ -187,7 +191,7 @@ Partial Public Class TDistribucion
             End Try
 
             Try
-                Dim SQLCommand As New System.Data.SqlClient.SqlCommand("If Exists(Select O.Name From sys.Objects O Where O.Name = 'Tmp_Sum_Ordenes_Detalle') begin drop table Tmp_Sum_Ordenes_Detalle end", MyconsultaSQL)
+                Dim SQLCommand As New System.Data.SqlClient.SqlCommand("If Exists(Select O.Name From sys.Objects O Where O.Name = '" & pTmpSum & "') begin drop table " & pTmpSum & " end", MyconsultaSQL)
                 SQLCommand.Connection.Open()
                 SQLCommand.ExecuteNonQuery()
                 SQLCommand.Connection.Close()
