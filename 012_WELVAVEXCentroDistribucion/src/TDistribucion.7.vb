@@ -149,7 +149,7 @@ Partial Public Class TDistribucion
             ' Drops, for each item, the branch stored as Destino in this distribution's saved
             ' rows, so the first query lists only branches that the second query does not already
             ' supply.
-            nJoin4.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Distinto, New TField("", "Select Destino From dbo.Inv_Dist_Detalle_Ped Where Emp_Id = A.Emp_Id And Suc_Id = A.Suc_Id And Dist_ID = " & pParam.DistribucionID & " And Articulo_Id = A.Articulo_Id"))
+            nJoin4.Where(New TField("", "(Select Count(*) From dbo.Inv_Dist_Detalle_Ped Where Emp_Id = A.Emp_Id And Suc_Id = A.Suc_Id And Dist_ID = " & pParam.DistribucionID & " And Articulo_Id = A.Articulo_Id And Destino = D.Suc_Id)"), OperadoresFiltros.Igual, 0)
 
             Dim nJoin1 As New TJoin(TTipoJoin.Izquierda, "Sucursal", "B", True)
             nJoin1.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -166,7 +166,7 @@ Partial Public Class TDistribucion
             Dim TSql As New TQuery(_Transaccion.Conexion)
             TSql.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.Null, "ID"))
             TSql.Selected(New TField("B", "Suc_Nombre", "Nombre"))
-            TSql.Selected(New TField("C", "Articulo_id", "Articulo"))
+            TSql.Selected(New TField("A", "Articulo_id", "Articulo"))
             TSql.Selected(New TValue(0, "Cantidad"))
             ' A branch with no matching Articulo_x_Compra row gets 0 stock instead of null.
             ' Transito has no such default and can be null.
@@ -182,7 +182,7 @@ Partial Public Class TDistribucion
             TSql.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, pParam.DocId)
             TSql.GroupBy("B", "Suc_Id")
             TSql.GroupBy("B", "Suc_Nombre")
-            TSql.GroupBy("C", "Articulo_Id")
+            TSql.GroupBy("A", "Articulo_Id")
 
             Dim nJoin44 As New TJoin(TTipoJoin.Izquierda, "Sucursal_x_Cedi", "D", True)
             nJoin44.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
