@@ -438,7 +438,8 @@ Partial Public Class TDistribucion
 
             Return True
         Catch ex As Exception
-
+            Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
 
         End Try
