@@ -279,8 +279,13 @@ Public Class TGuia
                 Throw New Exception(_MsgError)
             End If
             ' Lot rows are removed before item rows for the same guide.
-            Eliminar_Devoluciones()
-            Guardar_Devoluciones(pDevoluciones)
+            If Not Eliminar_Devoluciones() Then
+                Throw New Exception(_MsgError)
+            End If
+            If Not Guardar_Devoluciones(pDevoluciones) Then
+                Call Save_Msg(Me, _MsgError, "Guardar_Liquidacion")
+                Return False
+            End If
             _Transaccion.Commit()
             Guardar_Liquidacion = True
         Catch ex As Exception
@@ -373,10 +378,12 @@ Public Class TGuia
             ' When editing, the old detail is deleted first. That delete also returns the linked
             ' dispatches to "AP" with guide 0. The loop below then re-links the DES lines, so a
             ' modified guide ends up linked only to the rows now in Detalle.
-            Delete_Detalle()
+            If Not Delete_Detalle() Then
+                Return False
+            End If
         End If
         ' Detalle_id is assigned 1..n in the row order of Detalle. Actualizar_Estado_Detalles
-        ' relies on the same order.
+        ' finds each line by its document keys instead.
         Dim Linea As Integer = 1
         Dim SQL As New TInsert(_Transaccion.Conexion)
         Dim Update_Encabezado As New TUpdate(_Transaccion.Conexion)
@@ -617,6 +624,8 @@ Public Class TGuia
             Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
             Query.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             Query.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
+            Query.OrdenBy(New TField("A", "Pedido_Id"), TipoOrden.Ascendente)
+            Query.OrdenBy(New TField("A", "SubPedido_Id"), TipoOrden.Ascendente)
 
             If Not Query.Open Then
                 Throw New Exception(Query.MSG_Error)
@@ -805,19 +814,21 @@ Public Class TGuia
     Private Function Actualizar_Estado_Detalles() As Boolean
         Dim Update_Detalle As New TUpdate(_Transaccion.Conexion)
         Dim Fila As DataRow
-        Dim Linea As Integer = 1
         For Each Fila In _Cols.Detalle.Tables(0).Rows
             Update_Detalle.Clear()
             Update_Detalle.Table = "Inv_Guia_Detalle"
             Update_Detalle.SetValue("Estado", New TValue(Fila("Estado")))
             Update_Detalle.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             Update_Detalle.Where(New TField("Guia_id"), OperadoresFiltros.Igual, New TValue(_Cols.Guia_id))
-            Update_Detalle.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(Linea))
+            Update_Detalle.Where(New TField("Cedi_id"), OperadoresFiltros.Igual, New TValue(Fila("Cedi_id")))
+            Update_Detalle.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Fila("Suc_id")))
+            Update_Detalle.Where(New TField("Tipo_id"), OperadoresFiltros.Igual, New TValue(Fila("Tipo_id")))
+            Update_Detalle.Where(New TField("Documento_id"), OperadoresFiltros.Igual, New TValue(Fila("Documento_id")))
+            Update_Detalle.Where(New TField("SubDocumento_id"), OperadoresFiltros.Igual, New TValue(Fila("SubDocumento_id")))
             If Not Update_Detalle.Execute Then
                 _MsgError = Update_Detalle.MSG_Error
                 Return False
             End If
-            Linea += 1
         Next
         Return True
     End Function
