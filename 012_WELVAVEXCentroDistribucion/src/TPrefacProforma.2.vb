@@ -224,29 +224,30 @@ Partial Public Class TPrefacProforma
 
             'Borrar Detalle
             Resultado = Borrar_Detalle()
+            If Not Resultado Then Throw New Exception(_MsgError)
 
             ' Child rows are deleted before the header, which is last.
             If Resultado Then
                 'Borrar Servicio donde el Iva no es cero
-                Borrar_Servicio_Impuesto()
+                If Not Borrar_Servicio_Impuesto() Then Throw New Exception(_MsgError)
 
                 'Borrar  Servicios
-                Borrar_Servicios()
+                If Not Borrar_Servicios() Then Throw New Exception(_MsgError)
 
                 'Borrar Descuento
-                Borrar_Descuentos()
+                If Not Borrar_Descuentos() Then Throw New Exception(_MsgError)
 
                 'Borrar Gasto
-                Borrar_Gasto()
+                If Not Borrar_Gasto() Then Throw New Exception(_MsgError)
 
                 'Borrar Articulo Gasto
-                Borrar_Articulo_Gasto()
+                If Not Borrar_Articulo_Gasto() Then Throw New Exception(_MsgError)
 
                 'Borrar Impuesto
-                Borrar_Impuestos()
+                If Not Borrar_Impuestos() Then Throw New Exception(_MsgError)
 
                 'Borrar Promociones
-                Borrar_Promociones()
+                If Not Borrar_Promociones() Then Throw New Exception(_MsgError)
 
                 'Borrar Encabezado
                 command = New AccesoDatos.TDelete(_Transaccion.Conexion)
@@ -267,7 +268,7 @@ Partial Public Class TPrefacProforma
                     ' It runs inside the same transaction, so a later rollback undoes both.
                     If _Cols.Tipo = AccesoTablas.tipoFactura.Prefactura Then
                         'Restaurar Proforma
-                        Restaurar_Proforma_Encabezado()
+                        If Not Restaurar_Proforma_Encabezado() Then Throw New Exception(_MsgError)
                     End If
                 Else
                     Throw New Exception(command.MSG_Error)
