@@ -138,9 +138,10 @@ Partial Public Class TPrefacProforma
                 NextVal = xSQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, so callers cannot tell it apart from an empty
-            ' branch.
-            NextVal = 1
+            ' A failed query raises an error instead of yielding a number.
+            _MsgError = xSQL.MSG_Error
+            Call Save_Msg(Me, _MsgError, "GetNext_Identity")
+            Throw New Exception(_MsgError)
         End If
 
         Return CType(NextVal, Long)
@@ -344,10 +345,9 @@ Partial Public Class TPrefacProforma
                                 Next
 
                             Case 3 : 'Pies
-                                ' Footer tags are processed only when the "|" separator
-                                ' appears after the first character. A lone tag with no
-                                ' separator is left unreplaced.
-                                If Fila.Item("Etiquetas").ToString.IndexOf("|") > 0 Then
+                                ' Footer tags are processed whenever Etiquetas is not
+                                ' empty, including a lone tag with no separator.
+                                If Fila.Item("Etiquetas").ToString <> "" Then
                                     For Each xValor As String In Fila.Item("Etiquetas").ToString.Split("|")
                                         xEtiqueta = xValor
                                         Select Case xEtiqueta.ToUpper
