@@ -65,7 +65,7 @@ Partial Public Class TPrefacProforma
 
             ' Must run before Insertar_Detalle, which reads the loaded exchange rate for every
             ' line.
-            Cargar_Moneda()
+            If Not Cargar_Moneda() Then Return False
 
             ' Table and column names come from the enum name of Tipo, so each enum name has to
             ' match an existing "PV_<name>_..." table and its column prefix.

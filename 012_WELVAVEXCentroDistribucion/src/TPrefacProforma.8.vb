@@ -54,7 +54,7 @@ Partial Public Class TPrefacProforma
             ' "PREFACTURA_Estado", so the enum names must match the database object names.
             _Update.Table = "PV_" & _Cols.Tipo.ToString() & "_Encabezado"
 
-            Cargar_Moneda()
+            If Not Cargar_Moneda() Then Return False
 
             _Update.SetValue("Cliente_Id", New TValue(_Rw.Item("Cliente_Id")))
             _Update.SetValue("Usuario_Id", New TValue(_Rw.Item("Usuario_Id")))

@@ -165,15 +165,24 @@ Partial Public Class TPrefacProforma
     ''' Moneda_Dolar from those parameters.
     ''' </summary>
     Private Function Cargar_Moneda() As Boolean
-        Dim _ParamEmp As New TParametrosEmpresa(_Transaccion.Conexion)
-        If _ParamEmp.Load(_Cols.Emp_Id) Then
-            _ParamEmpresa = _ParamEmp.Param
-        End If
+        Try
+            Dim _ParamEmp As New TParametrosEmpresa(_Transaccion.Conexion)
+            If _ParamEmp.Load(_Cols.Emp_Id) Then
+                _ParamEmpresa = _ParamEmp.Param
+            Else
+                _MsgError = "No hay datos"
+                Return False
+            End If
 
-        _Moneda_Tipo_Cambio = New TMonedaCambio(_Transaccion.Conexion)
-        ' The rate is taken for the current moment, not for the document date in _Cols.Fecha.
-        _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar)
+            _Moneda_Tipo_Cambio = New TMonedaCambio(_Transaccion.Conexion)
+            ' The rate is taken for the current moment, not for the document date in _Cols.Fecha.
+            _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar)
+            Return True
 
+        Catch ex As Exception
+            _MsgError = ex.Message
+            Return False
+        End Try
     End Function
 
     ''' <summary>
