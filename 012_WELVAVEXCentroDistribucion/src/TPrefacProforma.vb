@@ -396,12 +396,13 @@ Partial Public Class TPrefacProforma
             Info.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             Info.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Info.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
-            ' Only lines asking for more than the free stock (existence minus committed) are
-            ' returned. For example, existence 10 and committed 4 leave 6 free: a line of 7 is
-            ' listed and a line of 6 is not. Each draft line is compared on its own, so two lines
-            ' of 4 for the same article with 6 free are both let through. An article with no
-            ' Articulo_x_Bodega row in this warehouse fails the B conditions and is never listed.
-            Info.Where(New TField("A", "Cantidad"), OperadoresFiltros.MayorQ, xAxB_Existencia)
+            ' Only lines of articles whose total draft quantity exceeds the free stock (existence
+            ' minus committed) are returned. For example, existence 10 and committed 4 leave 6
+            ' free: a total of 7 is listed and a total of 6 is not. The quantities of all draft
+            ' lines of the same article are added up, so two lines of 4 with 6 free are listed. An
+            ' article with no Articulo_x_Bodega row in this warehouse fails the B conditions and
+            ' is never listed.
+            Info.Where(New TField("", "(Select Sum(X.Cantidad) From Pv_Prefactura_Web X Where X.Emp_Id = A.Emp_Id And X.Suc_Id = A.Suc_Id And X.Usuario_Id = A.Usuario_Id And X.Cliente_Id = A.Cliente_Id And X.Articulo_Id = A.Articulo_Id)"), OperadoresFiltros.MayorQ, xAxB_Existencia)
 
             ' True with zero rows means every draft line is covered by stock. False means only
             ' that the query failed.
