@@ -89,11 +89,12 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' This method has no Try block, unlike ListKey. An exception from ValidarConexion or
+    ''' This method has no Catch block, unlike ListKey. An exception from ValidarConexion or
     ''' ListKeyByNombre reaches the caller instead of turning into Nothing.
     ''' </summary>
     Public Function SubCategoriaArtNivel2_ListKeyByNombre(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel2) As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel2
         Dim vResult As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel2 = Nothing
+        Try
         If ValidarConexion(pConexion) Then
             Dim vCat As New WELVAVEX.Catalogos.TSubCategoriaArtNivel2(_Transaccion.Conexion)
             vCat.Col = pDatos
@@ -103,7 +104,9 @@ Partial Public Class TCatalogo
                 vResult = vCat.Col
             End If
         End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResult
     End Function
 
@@ -235,10 +238,11 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' Same rules as the level 2 version: no Try, and exceptions propagate to the caller.
+    ''' Same rules as the level 2 version: no Catch, and exceptions propagate to the caller.
     ''' </summary>
     Public Function SubCategoriaArtNivel3_ListKeyByNombre(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel3) As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel3
         Dim vResult As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel3 = Nothing
+        Try
         If ValidarConexion(pConexion) Then
             Dim vCat As New WELVAVEX.Catalogos.TSubCategoriaArtNivel3(_Transaccion.Conexion)
             vCat.Col = pDatos
@@ -246,15 +250,18 @@ Partial Public Class TCatalogo
                 vResult = vCat.Col
             End If
         End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResult
     End Function
 
     ''' <summary>
-    ''' Same rules as the level 2 version: no Try, and exceptions propagate to the caller.
+    ''' Same rules as the level 2 version: no Catch, and exceptions propagate to the caller.
     ''' </summary>
     Public Function SubCategoriaArtNivel4_ListKeyByNombre(ByVal pConexion As String, ByVal pDatos As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel4) As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel4
         Dim vResult As WELVAVEX.AccesoTablas.TRegSubCategoriaArtNivel4 = Nothing
+        Try
         If ValidarConexion(pConexion) Then
             Dim vCat As New WELVAVEX.Catalogos.TSubCategoriaArtNivel4(_Transaccion.Conexion)
             vCat.Col = pDatos
@@ -262,7 +269,9 @@ Partial Public Class TCatalogo
                 vResult = vCat.Col
             End If
         End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResult
     End Function
 
