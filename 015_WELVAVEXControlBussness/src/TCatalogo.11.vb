@@ -246,16 +246,21 @@ Inherits TControlBusiness
         ' Returns Nothing when validation fails or no record matches. Only Emp_Id, Articulo_Id and
         ' Suc_Id are placed on Col before the lookup.
         AXS_ListKey_Precios_Etiquetas = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim x As New WELVAVEX.Catalogos.TArticuloXSucursal(_Transaccion.Conexion)
-            x.Col.Emp_Id = pEmp_Id
-            x.Col.Articulo_Id = pArticulo_Id
-            x.Col.Suc_Id = pSuc_Id
-            If x.ListKey_AxS_Precios_Etiquetas Then
-                AXS_ListKey_Precios_Etiquetas = x.Col
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim x As New WELVAVEX.Catalogos.TArticuloXSucursal(_Transaccion.Conexion)
+                x.Col.Emp_Id = pEmp_Id
+                x.Col.Articulo_Id = pArticulo_Id
+                x.Col.Suc_Id = pSuc_Id
+                If x.ListKey_AxS_Precios_Etiquetas Then
+                    AXS_ListKey_Precios_Etiquetas = x.Col
+                End If
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Catch ex As Exception
+            AXS_ListKey_Precios_Etiquetas = Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
     End Function
 
     Public Function AXS_Lista(ByVal pConexion As String, ByVal pParam As ParamFilter) As List(Of TRegArticuloXSucursal)
