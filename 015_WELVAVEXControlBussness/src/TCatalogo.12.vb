@@ -9,7 +9,8 @@ Partial Public Class TCatalogo
     ''' <summary>
     ''' Every method in this class follows one pattern. It validates the connection string,
     ''' builds a catalogue table object on the shared transaction connection, delegates to it,
-    ''' and turns a failure or exception into an error result instead of rethrowing.
+    ''' and turns a failure or exception into an error result instead of rethrowing, except
+    ''' AXB_ExisteArticulo and AxB_Detalle_Lote, which rethrow exceptions.
     ''' </summary>
     Public Function AXB_ObtenerPosicionesArticulo(ByVal pConexion As String, ByVal pParam As ParamFilter) As Data.DataSet
         Dim pDataSet As Data.DataSet = Nothing
@@ -139,8 +140,8 @@ Partial Public Class TCatalogo
 
     Public Function AXB_ExisteArticulo(ByVal pConexion As String, ByVal pEmp_Id As Integer, pSuc_Id As Integer,
                                        pBodega_Id As Integer, pArticulo_Id As String) As Boolean
-        ' False covers three cases that callers cannot tell apart: the item does not exist,
-        ' the connection is invalid, or an exception was raised.
+        ' False covers two cases that callers cannot tell apart: the item does not exist,
+        ' or the connection is invalid. An exception is rethrown to the caller.
         Dim res As Boolean = False
         Try
             If ValidarConexion(pConexion) Then
@@ -150,7 +151,7 @@ Partial Public Class TCatalogo
                 End If
             End If
         Catch ex As Exception
-            res = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -186,8 +187,8 @@ Partial Public Class TCatalogo
 
     Public Function AxB_Detalle_Lote(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer,
                                      ByVal pBodega_Id As Integer, ByVal pArticulo_Id As String, ByVal pLote_Numero As String) As WELVAVEX.AccesoTablas.TRegArticuloXBodegaXLote
-        ' The result stays Nothing when the lot is not found, the connection is invalid, or an
-        ' exception occurs. There is no error text to tell these apart.
+        ' The result stays Nothing when the lot is not found or the connection is invalid. An
+        ' exception is rethrown to the caller.
         Dim mRegistro As WELVAVEX.AccesoTablas.TRegArticuloXBodegaXLote = Nothing
         Dim mObjArtXBod As WELVAVEX.Catalogos.TArticuloXBodega
 
@@ -206,7 +207,7 @@ Partial Public Class TCatalogo
                 End If
             End If
         Catch ex As Exception
-            mRegistro = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
