@@ -231,10 +231,16 @@ Partial Public Class TCatalogo
         Try
             If Me.ValidarConexion(pConexion) Then
                 Dim mObjCat As New WELVAVEX.Catalogos.TCliente(_Transaccion_Lealtad.Conexion)
-                ' The Boolean result of Listar_Socios_Lealtad is not checked. LstSocios is
-                ' returned as it stands after the call, whether or not the call succeeded.
-                mObjCat.Listar_Socios_Lealtad(pSocio_Telefono, pSocio_Correo, pSocio_Identificacion)
-                Cliente_Listar_Socios_Lealtad = mObjCat.LstSocios
+                ' A False result from Listar_Socios_Lealtad goes to the Catch, so the caller gets
+                ' Nothing. LstSocios is returned only when the call succeeded.
+                Try
+                    If (Not mObjCat.Listar_Socios_Lealtad(pSocio_Telefono, pSocio_Correo, pSocio_Identificacion)) Then
+                        Throw New Exception(mObjCat.MSG_Error)
+                    End If
+                    Cliente_Listar_Socios_Lealtad = mObjCat.LstSocios
+                Finally
+                    _Transaccion_Lealtad.Conexion.Close()
+                End Try
             End If
 
         Catch ex As Exception
