@@ -9,8 +9,8 @@ Partial Public Class TCatalogo
     ''' <summary>
     ''' Every member follows one pattern. It validates the key, builds a fresh table object on the
     ''' shared transaction connection, runs one operation and closes the connection in Finally. This
-    ''' list returns Nothing both when the key is rejected and when an exception is caught, so
-    ''' callers cannot tell a failure from a Nothing returned by Lista itself.
+    ''' list returns Nothing when the key is rejected and passes a caught exception on to the
+    ''' caller.
     ''' </summary>
     Public Function Proveedor_Lista(ByVal pConexion As String, ByVal pParam As ParamFilter) As List(Of TRegProveedor)
         Proveedor_Lista = Nothing
@@ -23,7 +23,7 @@ Partial Public Class TCatalogo
 
             End If
         Catch ex As Exception
-            Proveedor_Lista = Nothing
+            Throw
         Finally
             ' Finally runs on every path: a rejected key, success and a caught exception. The
             ' connection is therefore closed after each call, and a member that runs after it
@@ -39,11 +39,13 @@ Partial Public Class TCatalogo
             If Me.ValidarConexion(pConexion) Then
                 Dim _cb As TProveedor = New TProveedor(Me._Transaccion.Conexion)
 
-                ' When List returns False or the key is rejected, the result stays Nothing. Only a
-                ' caught exception yields an error DataSet from GenereDSError, so callers must
-                ' handle both Nothing and an error DataSet.
+                ' When the key is rejected, the result stays Nothing. A List failure or a caught
+                ' exception yields an error DataSet from GenereDSError, so callers must handle
+                ' both Nothing and an error DataSet.
                 If _cb.List(pParam) Then
                     Proveedor_List = _cb.Data()
+                Else
+                    Proveedor_List = GenereDSError(_cb.MSG_Error)
                 End If
             End If
         Catch ex As Exception
@@ -422,8 +424,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False means "no association found", but it is also returned for a rejected key or a caught
-    ''' exception. A False result is therefore not proof that the pair is free.
+    ''' False means "no association found", but it is also returned for a rejected key. A caught
+    ''' exception is passed on to the caller. A False result is therefore not proof that the pair is free.
     ''' </summary>
     Public Function ExisteCadenaAsociadaLaboratorio(ByVal pConexion As String, ByVal pCadena_Id As Integer, ByVal pCliente_Id As Integer) As Boolean
         ExisteCadenaAsociadaLaboratorio = False
@@ -438,7 +440,7 @@ Partial Public Class TCatalogo
                 ExisteCadenaAsociadaLaboratorio = _cb.ExisteCadenaAsociada
             End If
         Catch ex As Exception
-            ExisteCadenaAsociadaLaboratorio = False
+            Throw
 
         Finally
             Me._Transaccion.Conexion.Close()
@@ -595,12 +597,12 @@ Partial Public Class TCatalogo
             If Me.ValidarConexion(pConexion) Then
                 Dim _cb As TDescuentoVentaLaboratorioArticulo = New TDescuentoVentaLaboratorioArticulo(Me._Transaccion.Conexion)
 
-                ' This returns False for "no articles" and also for a rejected key or a caught
-                ' exception.
+                ' This returns False for "no articles" and also for a rejected key. A caught
+                ' exception is passed on to the caller.
                 ExistenArticulos = _cb.ExistenArticulos(pId)
             End If
         Catch ex As Exception
-            ExistenArticulos = False
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
