@@ -530,6 +530,8 @@ Partial Public Class TCatalogo
                         Impuesto_GuardarListaXArticulo = .MSG_Error
                     End If
                 End With
+            Else
+                Impuesto_GuardarListaXArticulo = "Conexión inválida"
             End If
         Catch ex As Exception
             Impuesto_GuardarListaXArticulo = ex.Message
