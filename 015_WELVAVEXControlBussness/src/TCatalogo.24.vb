@@ -381,18 +381,18 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False also comes back on an invalid connection or an exception, so a False result does not
-    ''' prove the identification is absent.
+    ''' True also comes back on an invalid connection or an exception, so only a False result
+    ''' means the identification is absent.
     ''' </summary>
     Public Function Monedero_Tarjeta_ExisteIdentificacion(pConexion As String, ByVal pEmp_id As Integer, ByVal pIdentificacion As String) As Boolean
-        Dim _Reg As Boolean = False
+        Dim _Reg As Boolean = True
         Try
             If ValidarConexion(pConexion) Then
                 Dim _Tabla As New WELVAVEX.Catalogos.TMonederoTarjeta(_Transaccion.Conexion)
                 _Reg = _Tabla.Existe_Identificacion(pEmp_id, pIdentificacion)
             End If
         Catch ex As Exception
-            _Reg = False
+            _Reg = True
         Finally
             _Transaccion.Conexion.Close()
         End Try
