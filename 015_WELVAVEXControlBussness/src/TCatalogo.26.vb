@@ -14,6 +14,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
     ''' </summary>
     Public Function List_Posicion_Articulo_Filtro(pConexion As String, pParam As ParamFilter) As DataSet
         Dim dss As DataSet = Nothing
+        Try
         If ValidarConexion(pConexion) Then
             Dim _Table As New TArticuloXBodega(_Transaccion.Conexion)
             If _Table.List_Posicion_Articulo_Filtro(pParam) Then
@@ -24,7 +25,11 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
         Else
             dss = GenereDSError("Conexion invalid!")
         End If
-        _Transaccion.Conexion.Close()
+        Catch ex As Exception
+            dss = GenereDSError(ex.Message)
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return dss
     End Function
     ''' <summary>
@@ -392,7 +397,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
                             End If
                         Else
                             dss = GenereDSError(_TableY.MSG_Error)
-                            Exit For
+                            Return dss
                         End If
                     Next
                     ' Posicion_Y stays absent when there were no X rows. Posicion_Z is likewise
@@ -413,7 +418,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
                                 End If
                             Else
                                 dss = GenereDSError(_TableZ.MSG_Error)
-                                Exit For
+                                Return dss
                             End If
                         Next
                     End If
