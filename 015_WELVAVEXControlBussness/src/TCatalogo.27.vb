@@ -246,7 +246,7 @@ Partial Public Class TCatalogo
     End Function
 
     Public Function Posicion_Z_ExisteImpresor(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pSucursal As Integer, ByVal pImpresor As Integer) As Boolean
-        Dim vResultado As String = ""
+        Dim vResultado As Boolean = False
         Try
 
             If Me.ValidarConexion(pConexion) Then
@@ -254,13 +254,13 @@ Partial Public Class TCatalogo
                 InvPosicionZ.Col.Emp_Id = pEmpresa
                 InvPosicionZ.Col.Suc_Id = pSucursal
                 InvPosicionZ.Col.Impresor_Id = pImpresor
-                InvPosicionZ.ExisteImpresorAsociado()
+                vResultado = InvPosicionZ.ExisteImpresorAsociado()
             Else
-                vResultado = "Conexion invalid!"
+                vResultado = False
             End If
 
         Catch ex As Exception
-            vResultado = ex.Message
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
@@ -540,6 +540,8 @@ Partial Public Class TCatalogo
                 If Not ART.SalvarImpuestoXArticulo() Then
                     vResultado = ART.MSG_Error
                 End If
+            Else
+                vResultado = "Conexion invalid!"
             End If
         Catch ex As Exception
             vResultado = ex.Message
@@ -564,6 +566,8 @@ Partial Public Class TCatalogo
                 If Not ART.EliminarImpuestoXArticulo() Then
                     vResultado = ART.MSG_Error
                 End If
+            Else
+                vResultado = "Conexion invalid!"
             End If
         Catch ex As Exception
             vResultado = ex.Message
