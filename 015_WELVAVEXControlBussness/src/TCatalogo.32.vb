@@ -6,8 +6,8 @@ Partial Public Class TCatalogo
     '------------------------------------------------------------------------------------------------
     '------------------------------------------------------------------------------------------------
     Public Function AutorizadorTarjetaRespuesta_ListKey(pConexion As String, pEmp_Id As Integer, pAutorizador_Id As Integer, pRespuesta_Id As Integer) As TRegAutorizadorTarjetaRespuesta
-        ' Returns the matching record or Nothing. An invalid connection, a key with no row and a
-        ' thrown exception all give Nothing, with no error text to tell them apart.
+        ' Returns the matching record or Nothing. An invalid connection and a key with no row give
+        ' Nothing. A thrown exception is passed on to the caller with its message.
         Dim aObj As WELVAVEX.Catalogos.TAutorizadorTarjetaRespuesta
         Dim RegValue As TRegAutorizadorTarjetaRespuesta
 
@@ -29,9 +29,10 @@ Partial Public Class TCatalogo
                 End If
             End If
         Catch ex As Exception
-            ' The exception is swallowed and its message is lost, so a lookup failure looks the
+            ' The exception is passed on with its message, so a lookup failure does not look the
             ' same as a missing row.
             RegValue = Nothing
+            Throw
         Finally
             ' Finally runs on every path, including an invalid connection and a caught exception,
             ' so the connection never stays open between calls and each call validates again.
