@@ -86,6 +86,8 @@ Partial Public Class TCatalogo
                 Dim obj As New TSubDocumento(_Transaccion.Conexion)
                 If obj.ConsultaParaReporte(pEmpresa) Then
                     Return obj.Data
+                Else
+                    Return GenereDSError(obj.MSG_Error)
                 End If
             Else
                 Return GenereDSError("Conexion invalid!")
