@@ -130,6 +130,8 @@ Partial Public Class TCatalogo
                 If Not _Servicio.GuardarImpuestoXServicio() Then
                     _SMG = _Servicio.MSG_Error
                 End If
+            Else
+                _SMG = "Conexion invalid!"
             End If
         Catch ex As Exception
             _SMG = ex.Message
@@ -153,6 +155,8 @@ Partial Public Class TCatalogo
                 If Not _Servicio.EliminarImpuestoXServicio() Then
                     _SMG = _Servicio.MSG_Error
                 End If
+            Else
+                _SMG = "Conexion invalid!"
             End If
         Catch ex As Exception
             _SMG = ex.Message
