@@ -531,8 +531,9 @@ Partial Public Class TCatalogo
         Return _Return
     End Function
     ''' <summary>
-    ''' False is also returned when the connection does not validate or an exception is raised.
-    ''' False therefore does not prove that the entry has no empty accounts.
+    ''' False is also returned when the connection does not validate. An exception returns True,
+    ''' so the entry is treated as incomplete. False therefore does not prove that the entry has
+    ''' no empty accounts.
     ''' </summary>
     Public Function Asiento_Tiene_Cuentas_Vacias(ByVal pConexion As String, ByVal pAsiento As TRegAsiento) As Boolean
         Dim _Return As Boolean = False
@@ -546,7 +547,7 @@ Partial Public Class TCatalogo
 
             End If
         Catch ex As System.Exception
-            _Return = False
+            _Return = True
         Finally
             _Transaccion.Conexion.Close()
 
