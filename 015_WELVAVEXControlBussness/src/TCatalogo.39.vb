@@ -437,12 +437,14 @@ Partial Public Class TCatalogo
                 objTabla.Col.Suc_id = pSuc_Id
 
 
-                ' When Verifica_Articulos_Excel returns False, Result stays Nothing and no
-                ' error dataset is built. An invalid connection also returns Nothing. Only an
-                ' exception produces a GenereDSError dataset, unlike the List methods, so
-                ' callers must test for Nothing.
+                ' When Verifica_Articulos_Excel returns False, a GenereDSError dataset carries
+                ' MSG_Error. An invalid connection still returns Nothing. Failures and
+                ' exceptions produce a GenereDSError dataset, but unlike the List methods
+                ' callers must still test for Nothing.
                 If objTabla.Verifica_Articulos_Excel(pDsArticulos) Then
                     Result = objTabla.Data
+                Else
+                    Result = GenereDSError(objTabla.MSG_Error)
                 End If
 
                 objTabla = Nothing
