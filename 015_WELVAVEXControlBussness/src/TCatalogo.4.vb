@@ -229,8 +229,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' Unlike its neighbours, this method returns Nothing on an exception, not an error dataset. A
-    ''' business failure still returns an error dataset, so callers must handle both shapes.
+    ''' Like its neighbours, this method returns an error dataset on an exception and Nothing for an
+    ''' invalid key. A business failure also returns an error dataset, so callers must handle both shapes.
     ''' </summary>
     Public Function Lista_Relacion_Sucursal_Cliente_CEDI(pConexion As String, pEmp_Id As Integer, pCedi_Id As Integer) As DataSet
         Dim result As DataSet = Nothing
@@ -249,7 +249,7 @@ Partial Public Class TCatalogo
             End If
 
         Catch ex As Exception
-            result = Nothing
+            result = GenereDSError(ex.Message)
         Finally
             _Transaccion.Conexion.Close()
         End Try
