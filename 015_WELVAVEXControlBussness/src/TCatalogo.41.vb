@@ -625,6 +625,8 @@ Public Class TCatalogo
                 If Not lDatos.Asociar_Tarjetas Then
                     Msg = lDatos.MSG_Error
                 End If
+            Else
+                Msg = "Conexion invalid!"
             End If
         Catch ex As Exception
             Msg = ex.Message
