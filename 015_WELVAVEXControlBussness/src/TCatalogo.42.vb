@@ -99,6 +99,7 @@ Partial Public Class TCatalogo
                     vResultado.Tables.Add(dtArticulo.Copy)
                 Else
                     vResultado = GenereDSError(oArticulos.MSG_Error)
+                    Return vResultado
                 End If
 
                 Dim oDescuentos As New WELVAVEX.Catalogos.TProvDefDescuento(_Transaccion.Conexion)
