@@ -15,7 +15,8 @@ Partial Public Class TCatalogo
     ''' <summary>
     ''' Every method in this class follows one pattern: validate pConexion, build a data object on
     ''' _Transaccion.Conexion, run one operation, and close the connection in Finally. Exceptions
-    ''' are turned into a return value and are not rethrown.
+    ''' are turned into a return value, except in Especificacion_ListKey and
+    ''' Especificacion_VerificarOrden, which pass them on to the caller.
     ''' </summary>
     Public Function Especificacion_InsertMultiple_Modulo(ByVal pConexion As String, ByVal pDatos As TRegEspecificacion, ByVal pRol_id As Integer, ByVal pUsuario_id As Integer, ByVal pModulo As Long, ByVal pUrl As String, ByVal pImagen As String) As String
 
@@ -171,9 +172,9 @@ Partial Public Class TCatalogo
             End If
 
         Catch ex As Exception
-            ' Nothing is returned alike for an invalid connection, a key that ListKey does not
-            ' find, and an exception, so callers cannot tell these cases apart.
-            Datos = Nothing
+            ' Nothing is returned alike for an invalid connection and a key that ListKey does not
+            ' find. An exception is passed on to the caller.
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -217,9 +218,9 @@ Partial Public Class TCatalogo
             End If
 
         Catch ex As Exception
-            ' A False from an invalid connection or an exception looks the same to the caller as a
-            ' False from VerificaOrden.
-            Mensaje = False
+            ' A False from an invalid connection looks the same to the caller as a False from
+            ' VerificaOrden. An exception is passed on to the caller.
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
