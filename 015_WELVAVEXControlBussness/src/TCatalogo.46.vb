@@ -429,6 +429,8 @@ Partial Public Class TCatalogo
                 If Not o.SalvarTemporadasXArticulo(pData.Tables(0)) Then
                     vMsg = o.MSG_Error
                 End If
+            Else
+                vMsg = "Conexion invalid!"
             End If
         Catch ex As Exception
             vMsg = ex.Message
