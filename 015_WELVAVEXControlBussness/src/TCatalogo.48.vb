@@ -362,27 +362,29 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' There is no Try block here. An exception reaches the caller instead of becoming an error
-    ''' DataSet as in the other List methods, and the Close below runs only when no exception is
-    ''' thrown.
+    ''' There is no Catch block here. An exception reaches the caller instead of becoming an error
+    ''' DataSet as in the other List methods, and the Close in Finally runs on every path.
     ''' </summary>
     Function TipoGastoXSucursal_List(ByVal pConexion As String, ByVal pParam As ParamFilter) As DataSet
         Dim oDatos As DataSet = Nothing
 
-        If ValidarConexion(pConexion) Then
+        Try
+            If ValidarConexion(pConexion) Then
 
-            Dim oTabla As New TTipoGastoXSucursal(_Transaccion.Conexion)
+                Dim oTabla As New TTipoGastoXSucursal(_Transaccion.Conexion)
 
-            If oTabla.List(pParam) Then
-                oDatos = oTabla.Data
+                If oTabla.List(pParam) Then
+                    oDatos = oTabla.Data
+                Else
+                    oDatos = GenereDSError(oTabla.MSG_Error)
+                End If
             Else
-                oDatos = GenereDSError(oTabla.MSG_Error)
+                oDatos = GenereDSError("Conexion invalid!")
             End If
-        Else
-            oDatos = GenereDSError("Conexion invalid!")
-        End If
 
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
 
         Return oDatos
 
