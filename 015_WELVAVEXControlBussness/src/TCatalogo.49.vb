@@ -139,6 +139,8 @@ Partial Public Class TCatalogo
                             lResp = Oficina.MSG_Error
                         End If
                     Next
+                Else
+                    lResp = Oficina.MSG_Error
                 End If
             Else
                 lResp = "Conexion invalid!"
@@ -160,9 +162,9 @@ Partial Public Class TCatalogo
         Try
             If Me.ValidarConexion(pConexion) Then
                 Dim Oficina As New WELVAVEX.Catalogos.TSucursalMeta(Me._Transaccion.Conexion)
+                Oficina.Col = pDatos
                 Oficina.Col.Emp_Id = pEmpresa
                 Oficina.Col.Periodo = pPeriodo
-                Oficina.Col = pDatos
 
                 If Oficina.Remove_Sucursal Then
                     If Not Oficina.Insert() Then
@@ -172,6 +174,8 @@ Partial Public Class TCatalogo
                         ' empty string, so callers test for that prefix.
                         lResp = "ID:" & Oficina.Col.Suc_Id
                     End If
+                Else
+                    lResp = Oficina.MSG_Error
                 End If
             Else
                 lResp = "Conexion invalid!"
