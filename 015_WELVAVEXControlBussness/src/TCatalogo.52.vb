@@ -349,9 +349,9 @@ Partial Public Class TCatalogo
                 _Transaccion.BeginTransaction()
                 Dim t_FE_Identificacion_Tributaria As New TFE_Identificacion_Tributaria(_Transaccion.Conexion)
                 t_FE_Identificacion_Tributaria.Col = pIdentificacionTributaria
-                ' Emp_Id is overwritten with pParametros.Empresa, so the company carried in
-                ' pIdentificacionTributaria is not used.
-                t_FE_Identificacion_Tributaria.Col.Emp_Id = pParametros.Empresa
+                ' When pParametros is given, Emp_Id is overwritten with pParametros.Empresa, so the
+                ' company carried in pIdentificacionTributaria is not used.
+                If Not IsNothing(pParametros) Then t_FE_Identificacion_Tributaria.Col.Emp_Id = pParametros.Empresa
                 If Not t_FE_Identificacion_Tributaria.Insert Then
                     ' Throwing sends the failure through the Catch, which rolls back. A plain
                     ' return would skip both Commit and RollBack.
