@@ -678,7 +678,7 @@ Partial Public Class TCatalogo
                 If Not tbl.Insert() Then
                     R = tbl.MSG_Error
                 Else
-                    R = "ID:" & tbl.Col.Servicio_Id
+                    R = "ID:" & tbl.Col.Comision_Id
                 End If
             Else
                 R = "Conexion invalid!"
