@@ -361,9 +361,9 @@ Partial Public Class TCatalogo
 #End Region
 #Region "ServicioExternoBitacoraActualizacion"
     ''' <summary>
-    ''' Success and an invalid connection both return the empty string here, because this region
-    ''' sets no text for a failed ValidarConexion. A caller that treats an empty string as success
-    ''' will also accept a rejected connection.
+    ''' The empty string means Insert succeeded. A failed ValidarConexion returns the connection
+    ''' message, so a caller that treats an empty string as success will not accept a rejected
+    ''' connection.
     ''' </summary>
     Public Function ServicioExternoBitacoraActualizacion_Insert(pConexion As String, pDatos As AccesoTablas.TRegServicioExternoBitacoraActualizacion) As String
         Dim vResultado As String = ""
@@ -378,6 +378,8 @@ Partial Public Class TCatalogo
                     vResultado = v.MSG_Error
                 End If
                 v = Nothing
+            Else
+                vResultado = "Conexion invalid!"
             End If
 
         Catch ex As Exception
@@ -389,8 +391,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' As in Insert, an invalid connection leaves the result empty, so it reads the same as a
-    ''' successful Modify.
+    ''' As in Insert, an invalid connection returns the connection message, so it never reads the
+    ''' same as a successful Modify.
     ''' </summary>
     Public Function ServicioExternoBitacoraActualizacion_Update(pConexion As String, pDatos As AccesoTablas.TRegServicioExternoBitacoraActualizacion) As String
         Dim vResultado As String = ""
@@ -405,6 +407,8 @@ Partial Public Class TCatalogo
                     vResultado = v.MSG_Error
                 End If
                 v = Nothing
+            Else
+                vResultado = "Conexion invalid!"
             End If
 
         Catch ex As Exception
@@ -416,7 +420,7 @@ Partial Public Class TCatalogo
 
     End Function
     ''' <summary>
-    ''' An invalid connection returns the empty string, which is the same text as a successful
+    ''' An invalid connection returns the connection message, not the empty string of a successful
     ''' delete.
     ''' </summary>
     Public Function ServicioExternoBitacoraActualizacion_Delete(pConexion As String, pDatos As AccesoTablas.TRegServicioExternoBitacoraActualizacion) As String
@@ -434,6 +438,8 @@ Partial Public Class TCatalogo
                     vResultado = v.MSG_Error
                 End If
                 v = Nothing
+            Else
+                vResultado = "Conexion invalid!"
             End If
 
         Catch ex As Exception
