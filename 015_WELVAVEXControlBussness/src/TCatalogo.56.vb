@@ -674,7 +674,7 @@ Partial Public Class TCatalogo
                 If Not det.Insert Then
                     ArticuloAtributo_Insert = det.MSG_Error
                 ElseIf Not artic.ModificarArticuloVariable(artic.Col.Articulo_Id) Then
-                    ArticuloAtributo_Insert = det.MSG_Error
+                    ArticuloAtributo_Insert = artic.MSG_Error
                 Else
                     ' The result is set to the ID text before the details are written. It is
                     ' replaced by the detail error text if that insert fails.
