@@ -624,23 +624,25 @@ Partial Public Class TCatalogo
 
 #Region " DataMatrix "
     ''' <summary>
-    ''' There is no Try block, so an exception from the check or the lookup reaches the caller.
+    ''' The Try block has no Catch, so an exception from the check or the lookup reaches the caller.
     ''' An invalid connection returns Nothing, while a failed lookup returns an error dataset,
     ''' so callers must handle both.
     ''' </summary>
     Public Function Obtener_Serie_Datamatrix(pConexion As String, pEmpId As Integer, pId_Articulo As String, pLote As String) As DataSet
         Dim Resultado As DataSet = Nothing
 
-        If ValidarConexion(pConexion) = True Then
-            Dim Obj As New TArticulo(_Transaccion.Conexion)
-            If Obj.Obtener_Serie_Datamatrix(pEmpId, pId_Articulo, pLote) Then
-                Resultado = Obj.Data
-            Else
-                Resultado = GenereDSError(Obj.MSG_Error)
+        Try
+            If ValidarConexion(pConexion) = True Then
+                Dim Obj As New TArticulo(_Transaccion.Conexion)
+                If Obj.Obtener_Serie_Datamatrix(pEmpId, pId_Articulo, pLote) Then
+                    Resultado = Obj.Data
+                Else
+                    Resultado = GenereDSError(Obj.MSG_Error)
+                End If
             End If
-        End If
-
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
 
         Return Resultado
     End Function
@@ -664,9 +666,9 @@ Partial Public Class TCatalogo
 
             Result = Obj.Buscar_Lote_Fecha_Vencimiento(pEmp_Id)
         Else
-            _Transaccion.Conexion.Close()
             Result = Resul_
         End If
+        _Transaccion.Conexion.Close()
 
 
         Return Result
