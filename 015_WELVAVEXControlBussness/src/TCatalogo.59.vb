@@ -239,6 +239,8 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
                 Msg_Error = Datos.Carga_Masiva_BulkCopy_Proveedor_Articulo(pDt, pDtAgencias, pAccion, pBD, pTabla, pColumnsAgencias, pColumnas, pColumnasAgencias, pColumnasArtProvAgencia)
+            Else
+                Msg_Error = "La conexión de usuario es incorrecta."
             End If
         Catch ex As Exception
             Msg_Error = ex.Message
@@ -254,6 +256,8 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
                 Msg_Error = Datos.Carga_Masiva_Artivulo_Descuento_BulkCopy(pDt, pAccion, pBD, pTabla, pColumnas)
+            Else
+                Msg_Error = "La conexión de usuario es incorrecta."
             End If
         Catch ex As Exception
             Msg_Error = ex.Message
@@ -269,6 +273,8 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
                 Msg_Error = Datos.Carga_Masiva_BulkCopy(pDt, pAccion, pBD, pTabla, pColumnas)
+            Else
+                Msg_Error = "La conexión de usuario es incorrecta."
             End If
         Catch ex As Exception
             Msg_Error = ex.Message
@@ -287,6 +293,8 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
                 Msg_Error = Datos.Carga_Masiva_Dinamica_BulkCopy(pDt, pTabla, pUsuarioId)
+            Else
+                Msg_Error = "La conexión de usuario es incorrecta."
             End If
         Catch ex As Exception
             Msg_Error = ex.Message
@@ -297,20 +305,23 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' This has no Try block, so exceptions reach the caller. The result of the load is discarded,
+    ''' This has no Catch block, so exceptions reach the caller. The result of the load is discarded,
     ''' and the caller gets the DataSet built by Datos.GenereDsError() instead.
     ''' </summary>
     Public Function Carga_Masiva_Dinamica_BulkCopy_Test(pConexion As String, pDt As DataTable, pTabla As TRegCXTabla, pUsuarioId As Integer) As DataSet
         Dim ds As DataSet = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
-            Datos.Carga_Masiva_Dinamica_BulkCopy(pDt, pTabla, pUsuarioId)
-            ' This Return exits before the Close further down.
-            Return Datos.GenereDsError()
-        Else
-            ds = GenereDSError("Conexión inválida")
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim Datos As New TCargaXTabla(_Transaccion.Conexion)
+                Datos.Carga_Masiva_Dinamica_BulkCopy(pDt, pTabla, pUsuarioId)
+                ' The Finally below closes the connection.
+                ds = Datos.GenereDsError()
+            Else
+                ds = GenereDSError("Conexión inválida")
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return ds
     End Function
 #End Region
@@ -443,8 +454,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' A single TPVAlertaArticulo is reused, and its Col is swapped for each row. Only the last
-    ''' row's outcome survives. Success gives "ID:" plus that row's Id, and failure gives its error.
+    ''' A single TPVAlertaArticulo is reused, and its Col is swapped for each row. The loop stops at
+    ''' the first failed row and returns its error. Otherwise the result is "ID:" plus the last row's Id.
     ''' An empty list returns "".
     ''' </summary>
     Public Function AlertaArticulo_Insert(pConexion As String, pDatos As List(Of TRegPVAlertaArticulo)) As String
@@ -458,6 +469,7 @@ Partial Public Class TCatalogo
                     Datos.Col = row
                     If Not Datos.Insert() Then
                         Msg_Error = Datos.MSG_Error()
+                        Exit For
                     Else
                         ' A success message is not empty, so callers must check for the "ID:"
                         ' prefix and not for an empty string.
