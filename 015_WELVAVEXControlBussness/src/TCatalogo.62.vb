@@ -731,16 +731,21 @@ Partial Public Class TCatalogo
         Dim vResultado As TRegNauca_x_Pais = Nothing
         Dim vCatalogo As WELVAVEX.Catalogos.TNauca_x_Pais
 
-        If ValidarConexion(pConexion) = True Then
-            vCatalogo = New WELVAVEX.Catalogos.TNauca_x_Pais(_Transaccion.Conexion)
-            vCatalogo.Col.Emp_Id = pEmp_id
-            vCatalogo.Col.Pais_Id = pPais_Id
-            vCatalogo.Col.Nauca_Id = pNauca_Id
-            If vCatalogo.ListKey Then
-                vResultado = vCatalogo.Col
+        Try
+            If ValidarConexion(pConexion) = True Then
+                vCatalogo = New WELVAVEX.Catalogos.TNauca_x_Pais(_Transaccion.Conexion)
+                vCatalogo.Col.Emp_Id = pEmp_id
+                vCatalogo.Col.Pais_Id = pPais_Id
+                vCatalogo.Col.Nauca_Id = pNauca_Id
+                If vCatalogo.ListKey Then
+                    vResultado = vCatalogo.Col
+                End If
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Catch ex As Exception
+            vResultado = Nothing
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResultado
     End Function
 
@@ -783,6 +788,8 @@ Partial Public Class TCatalogo
                 If vCatalogo.Insert() = False Then
                     vResultado = vCatalogo.MSG_Error
                 End If
+            Else
+                vResultado = "Conexion invalid!"
             End If
         Catch ex As Exception
             vResultado = ex.Message
@@ -794,20 +801,28 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' Returns an empty string unless Modify reports failure through MSG_Error.
+    ''' Returns an empty string on success, MSG_Error when Modify reports failure,
+    ''' "Conexion invalid!" when validation fails, or the exception text when something throws.
     ''' </summary>
     Public Function Credomatic_Bitacora_Update(pConexion As String, pDatos As TRegCredomaticBitacora) As String
         Dim vResultado As String = ""
         Dim vCatalogo As WELVAVEX.Catalogos.TCredomaticBitacora
 
-        If ValidarConexion(pConexion) = True Then
-            vCatalogo = New WELVAVEX.Catalogos.TCredomaticBitacora(_Transaccion.Conexion)
-            vCatalogo.Col = pDatos
-            If vCatalogo.Modify() = False Then
-                vResultado = vCatalogo.MSG_Error
+        Try
+            If ValidarConexion(pConexion) = True Then
+                vCatalogo = New WELVAVEX.Catalogos.TCredomaticBitacora(_Transaccion.Conexion)
+                vCatalogo.Col = pDatos
+                If vCatalogo.Modify() = False Then
+                    vResultado = vCatalogo.MSG_Error
+                End If
+            Else
+                vResultado = "Conexion invalid!"
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Catch ex As Exception
+            vResultado = ex.Message
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResultado
     End Function
 #End Region
