@@ -24,6 +24,8 @@ Partial Public Class TCatalogo
                 If Not lData.Insertar_DLL Then
                     mensaje = lData.MSG_Error
                 End If
+            Else
+                mensaje = "Conexion invalid!"
             End If
         Catch ex As Exception
             mensaje = ex.Message
@@ -170,11 +172,14 @@ Partial Public Class TCatalogo
     ''' </summary>
     Public Function Obtener_Fecha_DataMatrix(pConexion As String, pEmp_Id As Integer, pArticulo As String, pLote As String) As Date
         Dim lFecha As Date = "1900-01-01"
-        If ValidarConexion(pConexion) Then
-            Dim lData As New TDataMatrix(_Transaccion.Conexion)
-            lFecha = lData.Existe_DataMatrix(pEmp_Id, pArticulo, pLote)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim lData As New TDataMatrix(_Transaccion.Conexion)
+                lFecha = lData.Existe_DataMatrix(pEmp_Id, pArticulo, pLote)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return lFecha
     End Function
     ''' <summary>
@@ -184,12 +189,15 @@ Partial Public Class TCatalogo
     ''' </summary>
     Public Function Validar_DataMatrix(pConexion As String, pEmp_Id As Integer, pTexto As String, pFormato As Integer, pTodosFormatos As Boolean) As TRegDataMatrix
         Dim resp As TRegDataMatrix = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim lData As New TDataMatrix(_Transaccion.Conexion)
-            lData.Validar_DataMatrix(pEmp_Id, pTexto, pFormato, pTodosFormatos)
-            resp = lData.Col
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim lData As New TDataMatrix(_Transaccion.Conexion)
+                lData.Validar_DataMatrix(pEmp_Id, pTexto, pFormato, pTodosFormatos)
+                resp = lData.Col
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return resp
     End Function
     ''' <summary>
@@ -217,16 +225,19 @@ Partial Public Class TCatalogo
     ''' </summary>
     Public Function Consulta_Lote_Articulo(pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pBodega_Id As Integer, pArticulo_Id As String, pLote_Id As String) As TRegLoteArticulo
         Dim result As TRegLoteArticulo = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim lData As New TDataMatrix(_Transaccion.Conexion)
-            ' These two assignments have to come before the query call, which reads the
-            ' article and lot from ColLote.
-            lData.ColLote.Articulo_Id = pArticulo_Id
-            lData.ColLote.Lote = pLote_Id
-            lData.Consulta_Lote_Articulo(pEmp_Id, pSuc_Id, pBodega_Id)
-            result = lData.ColLote
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim lData As New TDataMatrix(_Transaccion.Conexion)
+                ' These two assignments have to come before the query call, which reads the
+                ' article and lot from ColLote.
+                lData.ColLote.Articulo_Id = pArticulo_Id
+                lData.ColLote.Lote = pLote_Id
+                lData.Consulta_Lote_Articulo(pEmp_Id, pSuc_Id, pBodega_Id)
+                result = lData.ColLote
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return result
     End Function
 #End Region
@@ -250,7 +261,7 @@ Partial Public Class TCatalogo
                 lResult = False
             End If
         Catch ex As Exception
-            lResult = ex.Message
+            lResult = False
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -266,13 +277,13 @@ Partial Public Class TCatalogo
                 ' where the other data classes here use Remove.
                 lData.Col.Id = pKiosco_Id
                 If Not lData.Eliminar Then
-                    lResult = lData.MSG_Error
+                    lResult = False
                 End If
             Else
                 lResult = False
             End If
         Catch ex As Exception
-            lResult = ex.Message
+            lResult = False
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -297,7 +308,7 @@ Partial Public Class TCatalogo
                 lResult = False
             End If
         Catch ex As Exception
-            lResult = ex.Message
+            lResult = False
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -528,7 +539,11 @@ Partial Public Class TCatalogo
                 lData.Col.Kiosco_Id = pKiosco_Id
                 If lData.Lista_ImagenesxKiosco Then
                     mDs = lData.Data
+                Else
+                    mDs = GenereDSError(lData.MSG_Error)
                 End If
+            Else
+                mDs = GenereDSError("Conexion invalid!")
             End If
         Catch ex As Exception
             mDs = GenereDSError(ex.Message)
@@ -737,7 +752,11 @@ Partial Public Class TCatalogo
                 lData.Col.Kiosco_Id = pKiosco_Id
                 If lData.Kiosco_x_Sucursal Then
                     mDs = lData.Data
+                Else
+                    mDs = GenereDSError(lData.MSG_Error)
                 End If
+            Else
+                mDs = GenereDSError("Conexion invalid!")
             End If
         Catch ex As Exception
             mDs = GenereDSError(ex.Message)
@@ -760,7 +779,11 @@ Partial Public Class TCatalogo
                 lData.Col.Emp_Id = pEmp_Id
                 If lData.Empresas_x_Kiosco Then
                     mDs = lData.Data
+                Else
+                    mDs = GenereDSError(lData.MSG_Error)
                 End If
+            Else
+                mDs = GenereDSError("Conexion invalid!")
             End If
         Catch ex As Exception
             mDs = GenereDSError(ex.Message)
@@ -788,7 +811,7 @@ Partial Public Class TCatalogo
                 lResult = False
             End If
         Catch ex As Exception
-            lResult = ex.Message
+            lResult = False
         Finally
             _Transaccion.Conexion.Close()
         End Try
