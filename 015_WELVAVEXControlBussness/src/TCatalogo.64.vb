@@ -26,7 +26,7 @@ Partial Public Class TCatalogo
                 End With
 
                 If Not mTabla.Remove() Then
-                    Return True
+                    Return False
                 End If
             Else
                 ' The table is never touched without a valid connection.
@@ -34,7 +34,7 @@ Partial Public Class TCatalogo
             End If
 
         Catch ex As Exception
-            _Error = ex.Message
+            _Error = False
         Finally
             ' Runs on every exit, including the early returns and any exception, so the
             ' connection is closed even when validation or removal fails.
