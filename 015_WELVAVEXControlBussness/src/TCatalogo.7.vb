@@ -13,8 +13,8 @@ Partial Public Class TCatalogo
     ''' through ValidarConexion, works on _Transaccion.Conexion, and closes that connection in
     ''' Finally. The connection is therefore closed after every call, including when validation
     ''' fails or an exception is thrown. This method returns the Col record filled by the
-    ''' active-lot query, or Nothing when the connection is invalid, the query reports failure,
-    ''' or an exception occurs.
+    ''' active-lot query, or Nothing when the connection is invalid or the query reports failure.
+    ''' An exception is passed on to the caller.
     ''' </summary>
     Public Function Articulo_ListaLoteActivo(ByVal pConexion As String, ByVal pEmp_Id As Integer,
                                              ByVal pArticulo_Id As String) As TRegArticulo
@@ -31,9 +31,10 @@ Partial Public Class TCatalogo
                 End If
             End If
         Catch ex As Exception
-            ' The exception text is dropped here, so callers see Nothing, the same as for an
-            ' invalid connection or a failed query.
+            ' The exception is passed on, so callers can tell it from an invalid connection
+            ' or a failed query.
             _Info = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -127,9 +128,8 @@ Partial Public Class TCatalogo
 
 
     ''' <summary>
-    ''' The result is the equivalent article id on success, an empty string when the connection
-    ''' is invalid, or the exception text when one is thrown. All three cases share one String
-    ''' result.
+    ''' The result is the equivalent article id on success, or an empty string when the connection
+    ''' is invalid. An exception is passed on to the caller.
     ''' </summary>
     Public Function Get_Equivalente(ByVal pConexion As String, ByVal pEmpId As Integer, ByVal pArticuloId As String) As String
         Dim _ArticuloEq As String = ""
@@ -139,7 +139,7 @@ Partial Public Class TCatalogo
                 _ArticuloEq = _Rn.Get_Equivalente(pEmpId, pArticuloId)
             End If
         Catch ex As Exception
-            _ArticuloEq = ex.Message
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -356,8 +356,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False covers three cases alike: the article is not composite, the connection is invalid,
-    ''' or an exception was thrown.
+    ''' False covers two cases alike: the article is not composite, or the connection is invalid.
+    ''' An exception is passed on to the caller.
     ''' </summary>
     Public Function Articulo_EsCompuesto(ByVal pConexion As String, ByVal pParam As ParamFilter) As Boolean
         Dim _Rn As Boolean = False
@@ -368,6 +368,7 @@ Partial Public Class TCatalogo
             End If
         Catch ex As Exception
             _Rn = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -375,8 +376,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False covers three cases alike: the article is not an external service, the connection
-    ''' is invalid, or an exception was thrown.
+    ''' False covers two cases alike: the article is not an external service, or the connection
+    ''' is invalid. An exception is passed on to the caller.
     ''' </summary>
     Public Function Articulo_EsServicioExterno(ByVal pConexion As String, ByVal pParam As ParamFilter) As Boolean
         Dim _Rn As Boolean = False
@@ -387,6 +388,7 @@ Partial Public Class TCatalogo
             End If
         Catch ex As Exception
             _Rn = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -394,8 +396,8 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False covers three cases alike: the article is not a valid child, the connection is
-    ''' invalid, or an exception was thrown.
+    ''' False covers two cases alike: the article is not a valid child, or the connection is
+    ''' invalid. An exception is passed on to the caller.
     ''' </summary>
     Public Function Articulo_EsHijoValido(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String) As Boolean
         Dim _Rn As Boolean = False
@@ -408,6 +410,7 @@ Partial Public Class TCatalogo
             End If
         Catch ex As Exception
             _Rn = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -591,18 +594,20 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' pConexion is never read and ValidarConexion is not called here. The query runs on
-    ''' whatever connection _Transaccion already holds, and Finally still closes that
+    ''' pConexion is checked through ValidarConexion before the query runs on the connection
+    ''' _Transaccion holds, and Finally still closes that
     ''' connection.
     ''' </summary>
     Public Function Articulo_Lista_Con_Especificacion_Uno(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pValor_Busqueda As String) As DataSet
         Dim _Ds As DataSet = Nothing
         Try
-            Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            If _Rn.Lista_Con_Especificacion_Uno(pEmp_Id, pSuc_Id, pValor_Busqueda) = True Then
-                _Ds = _Rn.Data
-            Else
-                _Ds = GenereDSError(_Rn.MSG_Error)
+            If ValidarConexion(pConexion) = True Then
+                Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                If _Rn.Lista_Con_Especificacion_Uno(pEmp_Id, pSuc_Id, pValor_Busqueda) = True Then
+                    _Ds = _Rn.Data
+                Else
+                    _Ds = GenereDSError(_Rn.MSG_Error)
+                End If
             End If
         Catch ex As Exception
             _Ds = GenereDSError(ex.Message)
@@ -613,18 +618,20 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' pConexion is never read and ValidarConexion is not called here. The query runs on
-    ''' whatever connection _Transaccion already holds, and Finally still closes that
+    ''' pConexion is checked through ValidarConexion before the query runs on the connection
+    ''' _Transaccion holds, and Finally still closes that
     ''' connection.
     ''' </summary>
     Public Function Articulo_Con_Especificacion_Uno(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pValor_Busqueda As String) As DataSet
         Dim _Ds As DataSet = Nothing
         Try
-            Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            If _Rn.Articulo_Con_Especificacion_Uno(pEmp_Id, pSuc_Id, pValor_Busqueda) = True Then
-                _Ds = _Rn.Data
-            Else
-                _Ds = GenereDSError(_Rn.MSG_Error)
+            If ValidarConexion(pConexion) = True Then
+                Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                If _Rn.Articulo_Con_Especificacion_Uno(pEmp_Id, pSuc_Id, pValor_Busqueda) = True Then
+                    _Ds = _Rn.Data
+                Else
+                    _Ds = GenereDSError(_Rn.MSG_Error)
+                End If
             End If
         Catch ex As Exception
             _Ds = GenereDSError(ex.Message)
@@ -635,18 +642,20 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' pConexion is never read and ValidarConexion is not called here. The query runs on
-    ''' whatever connection _Transaccion already holds, and Finally still closes that
+    ''' pConexion is checked through ValidarConexion before the query runs on the connection
+    ''' _Transaccion holds, and Finally still closes that
     ''' connection.
     ''' </summary>
     Public Function Lista_Con_Especificacion_Uno_Proveedor_Agencia(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pValor_Busqueda As String, ByVal pProv_Id As Integer, ByVal pAgen_Id As Integer, ByVal pBodega As Integer) As DataSet
         Dim _Ds As DataSet = Nothing
         Try
-            Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            If _Rn.Lista_Con_Especificacion_Uno_Proveedor_Agencia(pEmp_Id, pSuc_Id, pValor_Busqueda, pProv_Id, pAgen_Id, pBodega) = True Then
-                _Ds = _Rn.Data
-            Else
-                _Ds = GenereDSError(_Rn.MSG_Error)
+            If ValidarConexion(pConexion) = True Then
+                Dim _Rn As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                If _Rn.Lista_Con_Especificacion_Uno_Proveedor_Agencia(pEmp_Id, pSuc_Id, pValor_Busqueda, pProv_Id, pAgen_Id, pBodega) = True Then
+                    _Ds = _Rn.Data
+                Else
+                    _Ds = GenereDSError(_Rn.MSG_Error)
+                End If
             End If
         Catch ex As Exception
             _Ds = GenereDSError(ex.Message)
@@ -676,19 +685,21 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' pConexion is never read and ValidarConexion is not called here. The label query runs on
-    ''' whatever connection _Transaccion already holds, using the keys set on Col below.
+    ''' pConexion is checked through ValidarConexion before the label query runs on the
+    ''' connection _Transaccion holds, using the keys set on Col below.
     ''' </summary>
     Public Function Articulo_Info_Etiqueta(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String) As DataSet
         Dim _Ds As DataSet = Nothing
         Try
-            Dim _Rd As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            _Rd.Col.Emp_Id = pEmp_Id
-            _Rd.Col.Articulo_Id = pArticulo_Id
-            If _Rd.Info_Etiqueta() = True Then
-                _Ds = _Rd.Data
-            Else
-                _Ds = GenereDSError(_Rd.MSG_Error)
+            If ValidarConexion(pConexion) = True Then
+                Dim _Rd As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                _Rd.Col.Emp_Id = pEmp_Id
+                _Rd.Col.Articulo_Id = pArticulo_Id
+                If _Rd.Info_Etiqueta() = True Then
+                    _Ds = _Rd.Data
+                Else
+                    _Ds = GenereDSError(_Rd.MSG_Error)
+                End If
             End If
         Catch ex As Exception
             _Ds = GenereDSError(ex.Message)
