@@ -136,7 +136,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
                         AtributoDetail.Col.Valor = pValor
                         AtributoDetail.Col.Articulo_Atributo_Id = Atributo.Col.Id
                         If Not AtributoDetail.Modify_Valor Then
-                            resultado = tabla.MSG_Error
+                            resultado = AtributoDetail.MSG_Error
                         End If
                     Else
                         resultado = tabla.MSG_Error
@@ -173,7 +173,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
                     ' One table object is reused, and its Col is replaced for each detail row.
                     tablaAtributoDetail.Col = registroDetalle
                     If Not tablaAtributoDetail.Modify_Valor Then
-                        resultado = tabla.MSG_Error
+                        resultado = tablaAtributoDetail.MSG_Error
                     End If
                 Next
             Else
