@@ -273,7 +273,7 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
         Return mReturn
     End Function
     ''' <summary>
-    ''' Unlike the other lookups here, there is no Try block. An exception from ValidarConexion
+    ''' Unlike the other lookups here, there is no Catch block. An exception from ValidarConexion
     ''' or ListKeyByNombre reaches the caller instead of becoming a Nothing result. Nothing
     ''' comes back only when the connection check fails or no category matches pNombre for this
     ''' Emp_Id.
@@ -281,16 +281,19 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
     Public Function CategoriaArticulo_ListKeyByNombre(pConexion As String, ByVal pEmp_Id As Integer, pNombre As String) As TRegCategoriaArticulo
         Dim mReturn As TRegCategoriaArticulo = Nothing
 
-        If ValidarConexion(pConexion) Then
-            Dim mU As New TCategoriaArticulo(_Transaccion.Conexion)
-            mU.Col.Emp_Id = pEmp_Id
-            mU.Col.Nombre = pNombre
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim mU As New TCategoriaArticulo(_Transaccion.Conexion)
+                mU.Col.Emp_Id = pEmp_Id
+                mU.Col.Nombre = pNombre
 
-            If mU.ListKeyByNombre Then
-                mReturn = mU.Col
+                If mU.ListKeyByNombre Then
+                    mReturn = mU.Col
+                End If
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return mReturn
     End Function
     Public Function CategoriaArticulo_Lista(pConexion As String, pParam As ParamFilter) As List(Of TRegCategoriaArticulo)
@@ -439,23 +442,26 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
     End Function
     ''' <summary>
     ''' Same contract as CategoriaArticulo_ListKeyByNombre, but the name is matched inside one
-    ''' parent category, so Emp_Id and Categoria_Id both narrow the search. There is no Try
+    ''' parent category, so Emp_Id and Categoria_Id both narrow the search. There is no Catch
     ''' block, so exceptions reach the caller rather than producing Nothing.
     ''' </summary>
     Public Function SubCategoriaArt_ListKeyByNombre(pConexion As String, ByVal pEmp_Id As Integer, ByVal pCategoria_Id As Integer, pNombre As String) As TRegSubCategoriaArt
         Dim mReturn As TRegSubCategoriaArt = Nothing
 
-        If ValidarConexion(pConexion) Then
-            Dim mU As New TSubCategoriaArt(_Transaccion.Conexion)
-            mU.Col.Emp_Id = pEmp_Id
-            mU.Col.Categoria_Id = pCategoria_Id
-            mU.Col.Nombre = pNombre
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim mU As New TSubCategoriaArt(_Transaccion.Conexion)
+                mU.Col.Emp_Id = pEmp_Id
+                mU.Col.Categoria_Id = pCategoria_Id
+                mU.Col.Nombre = pNombre
 
-            If mU.ListKeyByNombre Then
-                mReturn = mU.Col
+                If mU.ListKeyByNombre Then
+                    mReturn = mU.Col
+                End If
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return mReturn
     End Function
 
@@ -541,17 +547,20 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
         Return mReturn
     End Function
     ''' <summary>
-    ''' There is no Try block, so exceptions from Lista_X_Nombres go to the caller. Nothing is
+    ''' There is no Catch block, so exceptions from Lista_X_Nombres go to the caller. Nothing is
     ''' returned only when the connection check fails. Otherwise the caller gets whatever list
     ''' Lista_X_Nombres produced.
     ''' </summary>
     Public Function SubCategoriaArt_ListaXNombres(pConexion As String, pParam As ParamFilter) As List(Of TRegSubCategoriaArt)
         Dim mReturn As List(Of TRegSubCategoriaArt) = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim mU As New TSubCategoriaArt(_Transaccion.Conexion)
-            mReturn = mU.Lista_X_Nombres(pParam)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim mU As New TSubCategoriaArt(_Transaccion.Conexion)
+                mReturn = mU.Lista_X_Nombres(pParam)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return mReturn
     End Function
     Public Function SubCategoriaArt_ListaTodos(pConexion As String, pParam As ParamFilter) As List(Of TRegSubCategoriaArt)
