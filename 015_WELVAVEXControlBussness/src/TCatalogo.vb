@@ -716,12 +716,11 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False covers both "code not found" and any failure: an invalid connection or an
-    ''' exception. A caller that reads False as "free to use" also accepts codes that were never
-    ''' checked.
+    ''' False means only "code not found". Any failure, an invalid connection or an
+    ''' exception, returns True, so a code that was never checked is not taken as free to use.
     ''' </summary>
     Public Function Existe_Cod_Parte_Proveedor(pConexion As String, pEmp_Id As Integer, pProv_Id As Integer, pCod_Parte As String) As Boolean
-        Dim result As Boolean = False
+        Dim result As Boolean = True
         Try
             If ValidarConexion(pConexion) Then
                 ' Works through the article-by-supplier catalogue, because the part code
@@ -733,7 +732,7 @@ Partial Public Class TCatalogo
                 result = objPrv.Existe_Cod_Parte_Proveedor
             End If
         Catch ex As Exception
-            result = False
+            result = True
         Finally
             _Transaccion.Conexion.Close()
         End Try
