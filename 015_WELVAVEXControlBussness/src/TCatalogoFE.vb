@@ -19,7 +19,7 @@ Public Class TCatalogoFE
         Try
             LResult = New TProvincia_FE(Me._Transaccion.Conexion).Lista(pParam)
         Catch ex As Exception
-            LResult = Nothing
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
@@ -33,7 +33,7 @@ Public Class TCatalogoFE
         Try
             LResult = New TCanton_FE(Me._Transaccion.Conexion).Lista(pParam)
         Catch ex As Exception
-            LResult = Nothing
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
@@ -47,7 +47,7 @@ Public Class TCatalogoFE
         Try
             LResult = New TDistrito_FE(Me._Transaccion.Conexion).Lista(pParam)
         Catch ex As Exception
-            LResult = Nothing
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
@@ -61,7 +61,7 @@ Public Class TCatalogoFE
         Try
             LResult = New TBarrio_FE(Me._Transaccion.Conexion).Lista(pParam)
         Catch ex As Exception
-            LResult = Nothing
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
