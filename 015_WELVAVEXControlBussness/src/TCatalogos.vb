@@ -585,42 +585,51 @@ Partial Public Class TCatalogo
         End Try
     End Function
     ''' <summary>
-    ''' This method has no Try. Exceptions from ValidarConexion or from the lookup reach the caller,
-    ''' and Close is then skipped.
+    ''' This method has no Catch. Exceptions from ValidarConexion or from the lookup reach the caller,
+    ''' after Close runs in the Finally.
     ''' </summary>
     Public Function ExisteCodigoEquivalente(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pEquivalente_Id As String) As Boolean
         ExisteCodigoEquivalente = False
-        If Me.ValidarConexion(pConexion) Then
-            Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            ' The TArticulo method takes the code first and the company second. This is the
-            ' reverse of ExisteCodigoArticulo's order below.
-            ExisteCodigoEquivalente = oOper.ExisteCodigoEquivalente(pEquivalente_Id, pEmp_Id)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If Me.ValidarConexion(pConexion) Then
+                Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                ' The TArticulo method takes the code first and the company second. This is the
+                ' reverse of ExisteCodigoArticulo's order below.
+                ExisteCodigoEquivalente = oOper.ExisteCodigoEquivalente(pEquivalente_Id, pEmp_Id)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
     End Function
     ''' <summary>
-    ''' No Try here, so exceptions reach the caller and Close is skipped on that path.
+    ''' No Catch here, so exceptions reach the caller after Close runs in the Finally.
     ''' </summary>
     Public Function ExisteCodigoArticulo(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String) As Boolean
         ExisteCodigoArticulo = False
-        If Me.ValidarConexion(pConexion) Then
-            Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            ' The company comes first here, while ExisteCodigoEquivalente and ExisteNombreArticulo
-            ' take it second.
-            ExisteCodigoArticulo = oOper.ExisteCodigoArticulo(pEmp_Id, pArticulo_Id)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If Me.ValidarConexion(pConexion) Then
+                Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                ' The company comes first here, while ExisteCodigoEquivalente and ExisteNombreArticulo
+                ' take it second.
+                ExisteCodigoArticulo = oOper.ExisteCodigoArticulo(pEmp_Id, pArticulo_Id)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
     End Function
     ''' <summary>
-    ''' No Try here, so exceptions reach the caller and Close is skipped on that path.
+    ''' No Catch here, so exceptions reach the caller after Close runs in the Finally.
     ''' </summary>
     Public Function ExisteNombreArticulo(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pNombre As String) As Boolean
         ExisteNombreArticulo = False
-        If Me.ValidarConexion(pConexion) Then
-            Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
-            ExisteNombreArticulo = oOper.ExisteNombreArticulo(pNombre, pEmp_Id)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If Me.ValidarConexion(pConexion) Then
+                Dim oOper As New WELVAVEX.Catalogos.TArticulo(_Transaccion.Conexion)
+                ExisteNombreArticulo = oOper.ExisteNombreArticulo(pNombre, pEmp_Id)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
     End Function
 
     Public Function Articulo_Update(ByVal pConexion As String, ByVal pDatos As TRegArticulo) As String
