@@ -48,6 +48,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
@@ -69,6 +70,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
@@ -344,6 +346,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
@@ -366,6 +369,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
@@ -387,6 +391,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
@@ -592,6 +597,7 @@ Public Class TContabilidad
             result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            cnxcia.Conexion.Close()
         End Try
 
         Return result
