@@ -65,7 +65,7 @@ Public Class TEmisorFE
                 End If
             End If
         Catch ex As Exception
-            rsp = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
             _Transaccion_FE.Conexion.Close()
