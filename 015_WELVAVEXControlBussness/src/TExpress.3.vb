@@ -274,7 +274,7 @@ Partial Public Class TExpress
     End Function
     ''' <summary>
     ''' True only when some sub-order has a Mov_Id above zero and is not in status "B". An error
-    ''' returns False, the same as an order with no movements.
+    ''' is passed on to the caller.
     ''' </summary>
     Private Function Orden_Con_Movimientos(pEmpresa As Integer, pCallcenter As Integer, pOrden As Integer) As Boolean
         Dim vTienemov As Boolean = False
@@ -305,7 +305,7 @@ Partial Public Class TExpress
             End If
 
         Catch ex As Exception
-            vTienemov = False
+            Throw
         Finally
             ' This method does not open or validate the connection, yet it closes it. Anything
             ' the caller does afterwards on _Transaccion.Conexion needs it reopened.
