@@ -36,7 +36,7 @@ Partial Public Class TExpress
     ''' <exclude></exclude>  
     Public Function Exp_Orden_Encabezado_Par_Detalle_Gen(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pCallcenter As Integer, ByVal pOrden As Int64, ByVal pEsPar As Boolean) As TRegExp_Orden_Encabezado_Par
         ' Nothing is the result for every path that does not find an order: a connection that
-        ' fails validation, a key with no match, or an error.
+        ' fails validation or a key with no match. An error is passed on to the caller.
         Exp_Orden_Encabezado_Par_Detalle_Gen = Nothing
         Try
             If ValidarConexion(pConexion) Then
@@ -175,9 +175,10 @@ Partial Public Class TExpress
                 End If
             End If
         Catch ex As Exception
-            ' Any exception from validation, lookup or copying is discarded and turned into
-            ' Nothing, so callers cannot tell a failed lookup from an order that does not exist.
+            ' Any exception from validation, lookup or copying is passed on to the caller, so a
+            ' failed lookup is not mistaken for an order that does not exist.
             Exp_Orden_Encabezado_Par_Detalle_Gen = Nothing
+            Throw
         Finally
             ' Runs on every path, including when ValidarConexion fails or an exception was caught,
             ' so callers always get the connection back closed and must reopen it before any
