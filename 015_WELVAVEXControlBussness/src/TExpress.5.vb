@@ -138,7 +138,7 @@ Partial Public Class TExpress
                                     ' the same row is reduced twice.
                                     mSubFacturar.Detalle_Facturar -= mDespArt.Cantidad
                                     mDAO_Factorar_articulo.Col = mSubFacturar
-                                    mDAO_Factorar_articulo.Modificar_DetFactuar()
+                                    If Not mDAO_Factorar_articulo.Modificar_DetFactuar() Then Throw New Exception(mDAO_Factorar_articulo.MSG_Error)
                                     mCantidadAFac = 0
 
                                     ' The remaining quantity is summed over every suborder row of
@@ -157,7 +157,7 @@ Partial Public Class TExpress
                                         For Each mSubDet As TRegExp_Suborden_Detalle_Par In mSubDetalles
                                             mSubDet.Detalle_Pedido = mCantidadAFac
                                             mDAO_Factorar_articulo.Col = mSubDet
-                                            mDAO_Factorar_articulo.Modificar_DetPedido()
+                                            If Not mDAO_Factorar_articulo.Modificar_DetPedido() Then Throw New Exception(mDAO_Factorar_articulo.MSG_Error)
                                         Next
                                     End If
                                     ' The article's tax rows get the same remaining quantity, so
@@ -168,7 +168,7 @@ Partial Public Class TExpress
                                         For Each mSubDetImp_local As TRegExp_Suborden_Detalle_Impuesto_Par In mSubDetImp
                                             mSubDetImp_local.Impuesto_Cantidad = mCantidadAFac
                                             mDAO_BD_det_imp_modificacion.Col = mSubDetImp_local
-                                            mDAO_BD_det_imp_modificacion.Modificar_DetImpCant()
+                                            If Not mDAO_BD_det_imp_modificacion.Modificar_DetImpCant() Then Throw New Exception(mDAO_BD_det_imp_modificacion.MSG_Error)
                                         Next
                                     End If
                                 End If
@@ -233,7 +233,7 @@ Partial Public Class TExpress
                                 mCol.Cambio_Efectivo = 0
                                 Dim mDAO_Total_Preventa = New WELVAVEX.EXPRESS.TExp_Orden_Encabezado_Par(Me._Transaccion.Conexion)
                                 mDAO_Total_Preventa.Col = mCol
-                                mDAO_Total_Preventa.ModicarTotal()
+                                If Not mDAO_Total_Preventa.ModicarTotal() Then Throw New Exception(mDAO_Total_Preventa.MSG_Error)
                             End If
                             '------------------------------------------------------MONTO A PAGAR-----------------------------------------------------
 
@@ -251,7 +251,7 @@ Partial Public Class TExpress
                                     mTip_Pago.Pago_Total = mTotal
                                     mTip_Pago.Pago_Total_Moneda = (mTotal / Convert.ToDouble(mTip_Pago.Pago_Total_Tipo_Cambio))
                                     mDAO_pago_venta_.Col = mTip_Pago
-                                    mDAO_pago_venta_.Modificar_Totales()
+                                    If Not mDAO_pago_venta_.Modificar_Totales() Then Throw New Exception(mDAO_pago_venta_.MSG_Error)
                                 Next
                             End If
 
@@ -316,7 +316,7 @@ Partial Public Class TExpress
                                                             End With
                                                             Dim mDAO_Detalle_Update = New WELVAVEX.Inventario.TMov_Inventario_Detalle(Me._Transaccion.Conexion)
                                                             mDAO_Detalle_Update.Col = mMov
-                                                            mDAO_Detalle_Update.Modificar_Totales()
+                                                            If Not mDAO_Detalle_Update.Modificar_Totales() Then Throw New Exception(mDAO_Detalle_Update.MSG_Error)
                                                             If mComprometerPreventa Then
                                                                 Dim mdatos As New TRegColaComprometido
                                                                 mdatos.Emp_id = mMov.Emp_Id
@@ -368,7 +368,7 @@ Partial Public Class TExpress
                                                     mCol_Mov_Inv.Total = mSubTotal
                                                     mCol_Mov_Inv.Precio_Total = mTotal
                                                     mDAO_Mov_Inv.Col = mCol_Mov_Inv
-                                                    mDAO_Mov_Inv.Modificar_Totales()
+                                                    If Not mDAO_Mov_Inv.Modificar_Totales() Then Throw New Exception(mDAO_Mov_Inv.MSG_Error)
                                                 End If
                                             End If
                                         End If
