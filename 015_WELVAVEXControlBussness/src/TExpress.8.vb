@@ -167,7 +167,7 @@ Partial Public Class TExpress
                             Dim cont As List(Of TRegMovimiento) = trans_pick.Where(Function(p) p.Estado <> "GU").Select(Function(A) A).ToList
 
                             If cont.Count > 0 Then
-                                Dim cont_no_aprobados As Integer = cont.Where(Function(A) A.Estado <> "GU").Select(Function(A) A).ToList.Count
+                                Dim cont_no_aprobados As Integer = cont.Where(Function(A) A.Estado <> "AP").Select(Function(A) A).ToList.Count
 
                                 If cont_no_aprobados < cont.Count Then
                                     resultado = "2"
