@@ -42,9 +42,8 @@ Partial Public Class TExpress
                 GenereDSError("Conexión inválida")
             End If
         Catch ex As Exception
-            ' Any exception is swallowed, so the caller cannot tell a failure from an invalid
-            ' connection or from no data.
-            lista = Nothing
+            ' Any exception is passed on to the caller, so a failure is not taken for no data.
+            Throw
         Finally
             ' Runs on every path, including an invalid connection and an exception.
             _Transaccion.Conexion.Close()
@@ -86,7 +85,7 @@ Partial Public Class TExpress
                 GenereDSError("Conexión inválida")
             End If
         Catch ex As Exception
-            lista = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
