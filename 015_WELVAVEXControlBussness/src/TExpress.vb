@@ -791,7 +791,9 @@ Partial Public Class TExpress
                 tran.Col.Emp_Id = pEmp_Id
                 tran.Col.CC_Id = pCC_Id
                 tran.Col.Cotizacion_Id = pCotizacion_Id
-                tran.ListKey()
+                If tran.ListKey() Then
+                    resultado = tran.Col
+                End If
             End If
         Catch ex As Exception
             resultado = Nothing
