@@ -20,9 +20,10 @@ Public Class TFacturaElectronica
             x_Empresas.Selected(New WELVAVEX.AccesoDatos.TField("Emp_Id"))
             x_Empresas.From(New WELVAVEX.AccesoDatos.TFrom("FE_Cola_Contingencia", True))
             If Not x_Empresas.Open Then Throw New Exception(x_Empresas.MSG_Error)
+            xResult = True
             For Each x_Empresa As DataRow In x_Empresas.Data.Rows
                 x_Factura_Electronica.Emp_Id = x_Empresa("Emp_Id")
-                x_Factura_Electronica.Procesa_Cola_Contingencia()
+                If Not x_Factura_Electronica.Procesa_Cola_Contingencia() Then xResult = False
             Next
 
         Catch ex As Exception
