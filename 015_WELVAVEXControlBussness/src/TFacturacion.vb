@@ -177,17 +177,20 @@ Public Class TFacturacion
     End Function
 
     ''' <summary>
-    ''' This has no Try block, so an exception from ValidarConexion or Determina_Promocion reaches
+    ''' An exception from ValidarConexion or Determina_Promocion is not caught here and reaches
     ''' the caller directly. pCantidad is an Integer here, while the scan methods take a Double
     ''' quantity, so fractional quantities cannot be passed.
     ''' </summary>
     Public Function Determinar_Articulo_Promocion(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer, ByVal pArt_id As String, ByVal pCantidad As Integer) As WELVAVEX.AccesoTablas.TRegFacturaPromocion
         Dim mReg As WELVAVEX.AccesoTablas.TRegFacturaPromocion = Nothing
-        If Me.ValidarConexion(pConexion) Then
-            Dim mFLin As TFacturaLinea = New TFacturaLinea(_Transaccion.Conexion)
-            mReg = mFLin.Determina_Promocion(pEmp_id, pSuc_id, pArt_id, pCantidad)
-        End If
-        _Transaccion.Conexion.Close()
+        Try
+            If Me.ValidarConexion(pConexion) Then
+                Dim mFLin As TFacturaLinea = New TFacturaLinea(_Transaccion.Conexion)
+                mReg = mFLin.Determina_Promocion(pEmp_id, pSuc_id, pArt_id, pCantidad)
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return mReg
     End Function
 
@@ -2438,8 +2441,8 @@ Public Class TFacturacion
     End Function
 
     ''' <summary>
-    ''' An empty string means the till was opened. Otherwise the text is MSG_Error or the exception
-    ''' message.
+    ''' An empty string means the till was opened. Otherwise the text is MSG_Error, "Conexión
+    ''' inválida!" or the exception message.
     ''' </summary>
     Public Function OperacionCaja_Apertura(ByVal pConexion As String, ByVal pCajaCierre As TRegCajaCierre) As String
         Dim mRes As String = ""
@@ -2451,6 +2454,8 @@ Public Class TFacturacion
                 If Not mCajCie.Apertura() Then
                     mRes = mCajCie.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -2879,6 +2884,8 @@ Public Class TFacturacion
                 If Not mTabla.OperacionCaja_Validar_Cierres Then
                     mRes = mTabla.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
