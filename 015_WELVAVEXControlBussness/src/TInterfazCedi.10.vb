@@ -28,10 +28,10 @@ Partial Public Class TInterfazCedi
             'Validar si la entrega ya fue procesada
             '====================================================================================================================================
             Dim Fil_Validar_Entrega As New ParamFilter
-            ' The filter uses the company, branch and warehouse held in ColsPedido on entry,
-            ' before the order for this record is loaded below.
+            ' The filter uses the company and warehouse held in ColsPedido on entry, before the
+            ' order for this record is loaded below, and the branch of this control record.
             Fil_Validar_Entrega.Empresa = pInterfazMasiva.ColsPedido.Emp_Id
-            Fil_Validar_Entrega.Sucursal = pInterfazMasiva.ColsPedido.Suc_Id
+            Fil_Validar_Entrega.Sucursal = pDrControl.Item("Referencia1")
             Fil_Validar_Entrega.Bodega = pInterfazMasiva.ColsPedido.Bodega_Cedi
             Fil_Validar_Entrega.TipoFiltro = TParam.CEFA_ENTREGA
             Fil_Validar_Entrega.Estado = TEstadoEntrega.Procesada
@@ -74,7 +74,8 @@ Partial Public Class TInterfazCedi
             End If
             ' An order with no detail lines cannot be matched against the delivery.
             If pInterfazMasiva.Data.Tables("Detalle").Rows.Count <= 0 Then
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                _MsgError = "El pedido no tiene detalle, no se puede procesar."
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
                 Return False
             End If
             '======================================================================================================
@@ -295,19 +296,19 @@ Partial Public Class TInterfazCedi
                     ' ----------------------------------------------------------------------------------------------------
 
 
-                    ' Remueve archivo de control
-                    ' ----------------------------------------------------------------------------------------------------
-                    If pInterfaz.Remove_Control_Entrega_SQL(pDrControl) = False Then
-                        pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
-                        Throw New Exception(pInterfaz.MSG_Error)
-                    End If
-                    ' ----------------------------------------------------------------------------------------------------
-
-
                     ' Guarda registro en bitácoras
                     ' ----------------------------------------------------------------------------------------------------
                     Fil_Validar_Entrega.Id = pInterfazMasiva.ColsPedido.Pedido_Id
                     Insertar_CEDI_Bitacora_Interfaz("Se ha recibido el pedido desde interfaz tercero de manera exitosa.", TEstadoBitacoraInterfaz.Exito, Fil_Validar_Entrega)
+                    ' ----------------------------------------------------------------------------------------------------
+
+
+                    ' Remueve archivo de control
+                    ' ----------------------------------------------------------------------------------------------------
+                    If pInterfaz.Remove_Control_Entrega_SQL(pDrControl) = False Then
+                        pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
+                        Throw New Exception(pInterfaz.MSG_Error)
+                    End If
                     ' ----------------------------------------------------------------------------------------------------
 
 
