@@ -214,6 +214,7 @@ Partial Public Class TInterfazCedi
                 If Int_CantErrores = 0 Then
                     If Not __Movimiento.Insert Then
                         pInterfaz.Modify_Mensaja_Error_Control_SQL(__Movimiento.MSG_Error, pDrControl)
+                        Throw New Exception(__Movimiento.MSG_Error)
                     Else
                         ' State moves from GU to AP only after Insert succeeded, and Aplicar runs
                         ' only in that branch.
@@ -221,17 +222,18 @@ Partial Public Class TInterfazCedi
                         __DrMovimiento.AcceptChanges()
                         If Not __Movimiento.Aplicar Then
                             pInterfaz.Modify_Mensaja_Error_Control_SQL(__Movimiento.MSG_Error, pDrControl)
+                            Throw New Exception(__Movimiento.MSG_Error)
                         End If
                     End If
 
-                    ' The control row is removed whether Insert or Aplicar failed or not. Their
-                    ' errors have already been written to it.
+                    ' The control row is removed only after Insert and Aplicar both succeeded.
                     If Not pInterfaz.Remove_Control_Entrega_SQL(pDrControl) Then
-                        pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
+                        pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
                         Throw New Exception(pInterfaz.MSG_Error)
                     End If
                 Else
                     pInterfaz.Modify_Mensaja_Error_Control_SQL("Detalle con errores", pDrControl)
+                    Throw New Exception("Detalle con errores")
                 End If
 
                 Int_CantErrores = 0
