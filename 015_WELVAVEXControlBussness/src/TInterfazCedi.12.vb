@@ -35,12 +35,12 @@ Partial Public Class TInterfazCedi
             dr("Numero_Solicitud") = pDrControl("Referencia3")
             If Not pInterfaz.List_Entrega_SQL(dr, False) Then
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
-                Throw New Exception(_MsgError)
+                Throw New Exception(pInterfaz.MSG_Error)
             End If
 
             If Not pInterfaz.Data.Tables.Contains("CEFA_SELTAVEX_ENV_ENTREGA") Then
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
-                Throw New Exception(_MsgError)
+                Throw New Exception(pInterfaz.MSG_Error)
             End If
 
             ' The check counts every delivery row, including bonus "B" lines, so the exact count
@@ -68,11 +68,19 @@ Partial Public Class TInterfazCedi
 
             If Not pInterfazMasiva.Obtener_Orden_Local_Detalle(pInterfazMasiva.ColsOrden.Emp_Id, pInterfazMasiva.ColsOrden.Suc_Id, pInterfazMasiva.ColsOrden.Orden_Id) Then
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                Dim oOrdenLocal As New WELVAVEX.Inventario.TOrdenLocal(_Transaccion.Conexion)
+                oOrdenLocal.Col = pInterfazMasiva.ColsOrden
+                oOrdenLocal.Col.Usuario_Anula = 3
+                oOrdenLocal.AnularOrdenInterCompany()
                 Throw New Exception(_MsgError)
             End If
 
             If pInterfazMasiva.Data.Tables("Detalle").Rows.Count <= 0 Then
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                Dim oOrdenLocal As New WELVAVEX.Inventario.TOrdenLocal(_Transaccion.Conexion)
+                oOrdenLocal.Col = pInterfazMasiva.ColsOrden
+                oOrdenLocal.Col.Usuario_Anula = 3
+                oOrdenLocal.AnularOrdenInterCompany()
                 Throw New Exception(_MsgError)
             End If
 
@@ -151,10 +159,9 @@ Partial Public Class TInterfazCedi
                     End If
                 End If
 
-                ' CInt rounds the cost, so this zero check uses the rounded value while the lines
-                ' below use the raw cost. For example, 0.4 and 0.5 both become 0 and are rejected.
-                Dim inCostoCifer As Integer = CInt(drDetalleEntrega("Costo"))
-                If String.IsNullOrEmpty(drDetalleEntrega("Costo")) Then
+                ' The zero check uses the unrounded cost, the same value used by the lines below.
+                Dim inCostoCifer As Double = If(IsDBNull(drDetalleEntrega("Costo")), 0.0, CDbl(drDetalleEntrega("Costo")))
+                If IsDBNull(drDetalleEntrega("Costo")) OrElse String.IsNullOrEmpty(drDetalleEntrega("Costo")) Then
                     _MsgError = "El Costo no existe en el detalle."
                     _Interfaz.Modify_Mensaja_Error_Entrega_SQL(_MsgError, drDetalleEntrega)
                     Throw New Exception(_MsgError)
