@@ -92,7 +92,7 @@ Partial Public Class TInterfazCedi
 
                 If Not oConteo.Insert Then
                     _Interfaz.Modify_Mensaja_Error_Control_SQL(oConteo.MSG_Error, _DrControl)
-                    Throw New Exception(_MsgError)
+                    Throw New Exception(oConteo.MSG_Error)
                 End If
 
                 ' The control row is removed only for regular orders, and only after the count
