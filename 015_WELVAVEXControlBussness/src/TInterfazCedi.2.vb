@@ -123,10 +123,10 @@ Partial Public Class TInterfazCedi
                         Else
                             'Desmarcar completamente la orden y sacarla de la cola
                             If Not InterfazCola.Insert_Hist Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                             If Not InterfazCola.Remove Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                         End If
 
@@ -149,10 +149,10 @@ Partial Public Class TInterfazCedi
                         Else
                             'Desmarcar completamente el pedido y sacarlo de la cola
                             If Not InterfazCola.Insert_Hist Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                             If Not InterfazCola.Remove Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                         End If
 
@@ -188,10 +188,10 @@ Partial Public Class TInterfazCedi
                         Else
                             'Desmarcar completamente el traslado y sacarlo de la cola
                             If Not InterfazCola.Insert_Hist Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                             If Not InterfazCola.Remove Then
-                                Throw New Exception(_MsgError)
+                                Throw New Exception(InterfazCola.MSG_Error)
                             End If
                         End If
 
@@ -214,8 +214,8 @@ Partial Public Class TInterfazCedi
 
     ''' <summary>
     ''' A failed document does not stop the loop. Each failure overwrites the return value, so only
-    ''' the last message is returned. An exception ends the loop and sets only _MsgError, and the
-    ''' return value keeps whatever was assigned before.
+    ''' the last message is returned. An exception ends the loop and sets both _MsgError and the
+    ''' return value to its message.
     ''' </summary>
     Private Function Interfaz_Tercero_Recibir_Masivo_SELTAVEX(ByVal pDrSucursal As DataRow, ByVal pInterfazMasiva As WELVAVEX.InterfazCedi.TCediInterfazMasiva) As String
         Interfaz_Tercero_Recibir_Masivo_SELTAVEX = ""
@@ -324,6 +324,7 @@ Partial Public Class TInterfazCedi
 
         Catch ex As Exception
             _MsgError = ex.Message
+            Interfaz_Tercero_Recibir_Masivo_SELTAVEX = ex.Message
         Finally
             ' The connection stays open across all rows and is closed once here.
             _Transaccion.Conexion.Close()
@@ -337,6 +338,7 @@ Partial Public Class TInterfazCedi
     ''' </summary>
     Private Function EnviarOrdenLocal_SELTAVEX(ByVal pCredenciales As InterfazCedi.Models.CredencialesOracle, ByVal pOrden As TOrdenLocal, ByVal pCola As InterfazCedi.TCediInterfazColaEnvio) As Boolean
         EnviarOrdenLocal_SELTAVEX = True
+        _MsgError = String.Empty
         Dim InterfazSELTAVEX As New InterfazCedi.TCediInterfaz(_Transaccion.Conexion, pCredenciales)
 
         Try
@@ -389,13 +391,13 @@ Partial Public Class TInterfazCedi
             ' The state changes only after the send succeeds. A later queue entry for this order
             ' is then dropped instead of resent.
             If Not pOrden.Modificar_Estado_Interfaz("EN") Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(pOrden.MSG_Error)
             End If
 
             ' History is written before the entry is removed, and both happen inside the caller's
             ' transaction.
-            If Not pCola.Insert_Hist Then Throw New Exception(_MsgError)
-            If Not pCola.Remove Then Throw New Exception(_MsgError)
+            If Not pCola.Insert_Hist Then Throw New Exception(pCola.MSG_Error)
+            If Not pCola.Remove Then Throw New Exception(pCola.MSG_Error)
 
         Catch ex As Exception
             _MsgError = ex.Message
