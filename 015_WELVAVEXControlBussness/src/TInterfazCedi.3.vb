@@ -77,9 +77,8 @@ Partial Public Class TInterfazCedi
             _MsgError = ex.Message
             flag = False
         Finally
-            ' The log status follows _MsgError, not flag. Any text already in _MsgError logs the
-            ' send as failed.
-            If String.IsNullOrEmpty(_MsgError) Then
+            ' The log status follows flag. A failed send is logged with the text in _MsgError.
+            If flag Then
                 Insertar_Bitacora_Interfaz_Envio("Se ha enviado el pedido a interfaz tercero de manera exitosa.", "EX", pCola.Cols)
             Else
                 Insertar_Bitacora_Interfaz_Envio("No se ha podido enviar la solicitud a interfaz tercero, error= " & _MsgError, "FA", pCola.Cols)
@@ -155,7 +154,7 @@ Partial Public Class TInterfazCedi
             _MsgError = ex.Message
             flag = False
         Finally
-            If String.IsNullOrEmpty(_MsgError) Then
+            If flag Then
                 Insertar_Bitacora_Interfaz_Envio("Se ha enviado el traslado a interfaz tercero de manera exitosa.", "EX", pCola.Cols)
             Else
                 Insertar_Bitacora_Interfaz_Envio("No se ha podido enviar la solicitud a interfaz tercero, error= " & _MsgError, "FA", pCola.Cols)
