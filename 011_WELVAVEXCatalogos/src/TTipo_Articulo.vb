@@ -271,6 +271,9 @@ Public Class TTipo_Articulo
 
             If Sp.Execute = True Then
                 Tabla.Tables.Add(Sp.Data)
+            Else
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Sp.MSG_Error, "GeneraArchivoTexto")
+                _MsgError = Sp.MSG_Error
             End If
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
