@@ -567,7 +567,7 @@ Public Class TVendedor
                 .Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TField("B", "Cadena_Id"))
                 ' As in ListaActivos, chain 0 means no chain filter.
                 If Param.Cadena <> Nothing Then
-                    .Where(New TField("Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
+                    .Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
                 End If
                 If Param.TipoFiltro = TParam.Nombre Then
                     .Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
