@@ -433,6 +433,7 @@ Public Class TVideoPrograma
             End If
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
             Return False
         End Try
     End Function
