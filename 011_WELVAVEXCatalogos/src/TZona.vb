@@ -242,9 +242,9 @@ Public Class TZona
                 ' Rows are read through the aliases above, including the accented Descripción, so
                 ' the two places must stay in step.
                 _Lista = (From Item In Query.Data.Rows
-                          Select New WELVAVEX.AccesoTablas.TRegZona With {.Descripcion = Item("Descripción"),
+                          Select New WELVAVEX.AccesoTablas.TRegZona With {.Descripcion = IIf(Not IsDBNull(Item("Descripción")), Item("Descripción"), ""),
                                                              .Zona_Id = Item("Id"),
-                                                             .Nombre = Item("Nombre")}).ToList
+                                                             .Nombre = IIf(Not IsDBNull(Item("Nombre")), Item("Nombre"), "")}).ToList
             Else
                 ' Thrown so that the shared catch logs the error and returns Nothing.
                 Throw New System.Exception(Query.MSG_Error)
