@@ -266,8 +266,8 @@ Public Class TPromocionCupon
             End If
             ' One TDelete is reused for all four tables. Clear runs after each Execute so the
             ' Where conditions of one table are not carried into the next.
-            _delete.Clear()
             _Bitacora.Add("Promocion_Cupon_Articulo", _delete.SQL, _Cols.Emp_Id, 0, 0, 0, "")
+            _delete.Clear()
             'clientes
             _delete.Table = "Promocion_Cupon_Cliente"
             _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
@@ -276,8 +276,8 @@ Public Class TPromocionCupon
                 _MsgError = _delete.MSG_Error
                 Return False
             End If
-            _delete.Clear()
             _Bitacora.Add("Promocion_Cupon_Cliente", _delete.SQL, _Cols.Emp_Id, 0, 0, 0, "")
+            _delete.Clear()
             'sucursales
             _delete.Table = "Promocion_Cupon_Sucursal"
             _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
@@ -286,8 +286,8 @@ Public Class TPromocionCupon
                 _MsgError = _delete.MSG_Error
                 Return False
             End If
-            _delete.Clear()
             _Bitacora.Add("Promocion_Cupon_Sucursal", _delete.SQL, _Cols.Emp_Id, 0, 0, 0, "")
+            _delete.Clear()
             'Tipos de clientes
             _delete.Table = "Promocion_Cupon_Tipo_Cliente"
             _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
@@ -296,8 +296,8 @@ Public Class TPromocionCupon
                 _MsgError = _delete.MSG_Error
                 Return False
             End If
-            _delete.Clear()
             _Bitacora.Add("Promocion_Cupon_Tipo_Cliente", _delete.SQL, _Cols.Emp_Id, 0, 0, 0, "")
+            _delete.Clear()
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
