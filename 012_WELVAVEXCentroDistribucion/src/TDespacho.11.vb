@@ -169,7 +169,7 @@ Partial Public Class TDespacho
             If u.Execute Then
                 Return True
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(u.MSG_Error)
             End If
 
         Catch ex As Exception
@@ -293,7 +293,7 @@ Partial Public Class TDespacho
                 End If
                 Return True
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(u.MSG_Error)
             End If
 
         Catch ex As Exception

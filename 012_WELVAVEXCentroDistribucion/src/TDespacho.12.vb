@@ -63,7 +63,7 @@ Partial Public Class TDespacho
             mUpdate.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
             mUpdate.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
             If mUpdate.Execute() = False Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(mUpdate.MSG_Error)
             End If
 
             Return True
@@ -112,14 +112,14 @@ Partial Public Class TDespacho
                     mUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(mRow.Item("Id")))
                     mUpdate.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(mRow.Item("Detalle_Id")))
                     If mUpdate.Execute() = False Then
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(mUpdate.MSG_Error)
                     End If
 
                 Next
 
             Else
 
-                Throw New Exception(_MsgError)
+                Throw New Exception(mUpdate.MSG_Error)
             End If
 
             Return True
@@ -181,12 +181,12 @@ Partial Public Class TDespacho
                     mInsert.Into("Detalle_Existente", New TValue(True))
                     mInsert.Into("Fecha_Actualizacion", New TValue(Now))
                     If mInsert.Execute = False Then
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(mInsert.MSG_Error)
                     End If
                     mLinea = mLinea + 1
                 Next
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(mDelete.MSG_Error)
             End If
             Return True
         Catch ex As Exception
@@ -237,11 +237,11 @@ Partial Public Class TDespacho
                     mUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(mRowD.Item("Id")))
 
                     If mUpdate.Execute() = False Then
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(mUpdate.MSG_Error)
                     End If
 
                 Else
-                    Throw New Exception(_MsgError)
+                    Throw New Exception(mUpdate.MSG_Error)
                 End If
 
             Next

@@ -288,7 +288,7 @@ Partial Public Class TDespacho
                 Update.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
 
                 If Not Update.Execute Then
-                    Throw New Exception(_MsgError)
+                    Throw New Exception(Update.MSG_Error)
                 End If
 
                 ' A header left with no lines is removed after its totals are written.
@@ -303,7 +303,7 @@ Partial Public Class TDespacho
                     pDelete.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
 
                     If Not pDelete.Execute Then
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(pDelete.MSG_Error)
                     End If
 
                 End If
@@ -311,7 +311,7 @@ Partial Public Class TDespacho
                 Return True
 
             Else
-                Throw New Exception(_MsgError)
+                Throw New Exception(Qy.MSG_Error)
             End If
 
         Catch ex As Exception
@@ -349,7 +349,7 @@ Partial Public Class TDespacho
             IsOk = pUpdate.Execute
 
             If Not IsOk Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(pUpdate.MSG_Error)
             Else
                 pRows_Afectadas = pUpdate.RowAfected
             End If

@@ -230,7 +230,7 @@ Partial Public Class TDespacho
                _ParamEmpresa.Param.Formato_Pais = FormatoPais.Panama_Formato Or _
                _ParamEmpresa.Param.Formato_Pais = FormatoPais.Colombia_Formato Then
                 If Not _Caja.Actualiza_NumeroTipoConsecutivo(_Subdocumento.Col.TipoConsecutivo) Then
-                    Throw New Exception(_MsgError)
+                    Throw New Exception(_Caja.MSG_Error)
                 End If
                 ' The range switch runs only when more than the active resolution is allowed,
                 ' billing is not finished, both resolutions are in use and the subdocument
