@@ -186,8 +186,8 @@ Partial Public Class TDespacho
 
     ''' <summary>
     ''' Next detail number is MAX(Detalle_Id) + 1, counted per company, branch, prefactura and web
-    ''' order. For example, existing 1, 2 and 4 give 5. It returns 1 when there are no rows, and
-    ''' also when the query fails.
+    ''' order. For example, existing 1, 2 and 4 give 5. It returns 1 when there are no rows; a
+    ''' failed query throws with the query's error.
     ''' </summary>
     Private Function Obtener_Siguiente_Detalle(pPrefactura_Id As Integer, pPedidoweb_Id As Integer) As Integer
         Dim mMaximo As New TQuery(_Transaccion.Conexion)
@@ -206,7 +206,7 @@ Partial Public Class TDespacho
                 Return mMaximo.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(mMaximo.MSG_Error)
         End If
     End Function
 

@@ -97,9 +97,8 @@ Partial Public Class TDespacho
 
         Else
 
-            ' A failed query also yields 1, which can repeat a number already in use for this
-            ' order.
-            Return 1
+            ' A failed query throws with the query's error.
+            Throw New Exception(Query.MSG_Error)
 
         End If
 
