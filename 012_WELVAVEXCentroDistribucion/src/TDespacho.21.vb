@@ -114,7 +114,9 @@ Partial Public Class TDespacho
         Try
             ' Only a "Conteos" table in _Data with at least one row selects the counted branch.
             ' Otherwise the ordered quantity is used as Detalle_Cantidad.
-            LlenarConteosEntrada(1)
+            If Not LlenarConteosEntrada(1) Then
+                Return Nothing
+            End If
             Dim bConteos As Boolean
             Dim dRow As DataRow
             Dim lConteos As String = Nothing
