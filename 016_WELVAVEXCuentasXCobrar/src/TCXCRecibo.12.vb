@@ -135,8 +135,8 @@ Partial Public Class TCXCRecibo
                     Return _Query.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' A failed query also yields 1 and sets no _MsgError.
-                Return 1
+                ' A failed query throws with its error.
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -178,8 +178,8 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                     Return (Numero + 1)
                 End If
             Else
-                ' A failed query also yields 1, not an error.
-                Return 1
+                ' A failed query throws with its error.
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
