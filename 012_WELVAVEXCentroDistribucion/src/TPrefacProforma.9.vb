@@ -176,7 +176,10 @@ Partial Public Class TPrefacProforma
 
             _Moneda_Tipo_Cambio = New TMonedaCambio(_Transaccion.Conexion)
             ' The rate is taken for the current moment, not for the document date in _Cols.Fecha.
-            _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar)
+            If _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar) < 0 Then
+                _MsgError = _Moneda_Tipo_Cambio.MSG_Error
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
