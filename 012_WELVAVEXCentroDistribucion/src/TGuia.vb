@@ -327,9 +327,7 @@ Public Class TGuia
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1. The header insert then fails if guide 1 already
-            ' exists, and the whole transaction is rolled back.
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
     Private Function Aplicar_Guia() As Boolean

@@ -212,8 +212,7 @@ Partial Public Class TEcoArticulo
                     Return .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                ' A failed open also yields 1.
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function

@@ -445,7 +445,7 @@ Public Class TEcoArticuloSugerido
     End Sub
     ''' <summary>
     ''' Next Consecutivo per company is the current maximum plus one. With a maximum of 7 it returns
-    ''' 8. A company with no rows, or a failed query, gives 1.
+    ''' 8. A company with no rows gives 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Sel_Id As New TQuery(_Transaccion.Conexion)
@@ -459,7 +459,7 @@ Public Class TEcoArticuloSugerido
                 Return Sel_Id.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Sel_Id.MSG_Error)
         End If
     End Function
 End Class

@@ -262,8 +262,7 @@ Public Class TEcoArticuloSustutitoDetalle
                 Return CLng(oQuery.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also gives 1.
-            Return 1
+            Throw New Exception(oQuery.MSG_Error)
         End If
     End Function
 

@@ -326,7 +326,7 @@ Public Class TEcoArticuloXSucursal
     End Sub
     ''' <summary>
     ''' The next id is the highest Articulo_Id for the company plus one; for example, a maximum of
-    ''' 41 gives 42. With no rows, or if the query fails, it returns 1.
+    ''' 41 gives 42. With no rows it returns 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -341,7 +341,7 @@ Public Class TEcoArticuloXSucursal
                 Return CLng(SQL.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
 
     End Function

@@ -450,7 +450,7 @@ Public Class TEcoCarrito
 
     ''' <summary>
     ''' Returns the highest Carrito_Id for Col.Empresa plus one. It returns 1 when the company has
-    ''' no carts or the query does not open.
+    ''' no carts; a query that does not open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -468,7 +468,7 @@ Public Class TEcoCarrito
                 End If
             End If
 
-            Return 1
+            Throw New Exception(.MSG_Error)
         End With
 
     End Function

@@ -428,9 +428,7 @@ Public Class TEcoDepartamento
                 Return vqry.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            ' When the query cannot be opened, 1 is returned as well, the same as for a company
-            ' with no departments.
-            Return 1
+            Throw New Exception(vqry.MSG_Error)
         End If
     End Function
 #End Region

@@ -321,7 +321,7 @@ Public Class TEcoGastoEnvioXArticulo
 
     ''' <summary>
     ''' Returns the next Gasto_Id as the company's highest Gasto_Id across all its products plus
-    ''' one. It gives 1 when the company has no rows or the query fails.
+    ''' one. It gives 1 when the company has no rows; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim qry As New TQuery(_Transaccion.Conexion)
@@ -336,7 +336,7 @@ Public Class TEcoGastoEnvioXArticulo
                 Return qry.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(qry.MSG_Error)
         End If
     End Function
 #End Region

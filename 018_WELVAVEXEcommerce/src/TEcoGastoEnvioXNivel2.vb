@@ -276,8 +276,7 @@ Public Class TEcoGastoEnvioXNivel2
                 Return CLng(QueryT.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1, the same as an empty table.
-            Return 1
+            Throw New Exception(QueryT.MSG_Error)
         End If
     End Function
 End Class

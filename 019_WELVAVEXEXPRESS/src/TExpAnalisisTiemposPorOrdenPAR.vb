@@ -353,8 +353,7 @@ Public Class TExpAnalisisTiemposPorOrdenPAR
                     Return .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                ' Failing to open the query also yields 1.
-                Return 1
+                Throw New Exception(.MSG_Error)
             End If
         End With
     End Function
