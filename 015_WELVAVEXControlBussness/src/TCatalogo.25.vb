@@ -379,8 +379,9 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' False covers three cases: no association, a rejected connection and an exception. A caller
-    ''' cannot tell them apart, so False alone does not show that the pair is free.
+    ''' False covers two cases: no association and a rejected connection. An exception is passed
+    ''' on to the caller. A caller cannot tell the two apart, so False alone does not show that the
+    ''' pair is free.
     ''' </summary>
     Public Function ExisteCadenaAsociadaMonedero(pConexion As String, pCadena_Id As Integer, pCliente_Id As Integer) As Boolean
         Dim result As Boolean = False
@@ -392,7 +393,7 @@ Partial Public Class TCatalogo
                 result = manTable.ExisteCadenaAsociada
             End If
         Catch ex As Exception
-            result = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
