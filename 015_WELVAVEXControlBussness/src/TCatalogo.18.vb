@@ -263,6 +263,8 @@ Partial Public Class TCatalogo
                 If (Not mObjCat.Actualiza_Socio_Lealtad(pSocio_Id)) Then
                     Cliente_Actualiza_Socio_Lealtad = mObjCat.MSG_Error
                 End If
+            Else
+                Cliente_Actualiza_Socio_Lealtad = "Conexión invalida"
             End If
         Catch ex As Exception
             Cliente_Actualiza_Socio_Lealtad = ex.Message
