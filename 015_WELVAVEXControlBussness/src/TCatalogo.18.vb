@@ -182,8 +182,7 @@ Partial Public Class TCatalogo
                 ' caller gets the blank record from above with no Msg_Error set.
                 If mObjCatalogoInternal.ListKey Then
                     ' This object runs on _Transaccion_Lealtad.Conexion, not on the connection
-                    ' checked by ValidarConexion. Only _Transaccion.Conexion is closed in the
-                    ' Finally.
+                    ' checked by ValidarConexion. The Finally closes both connections.
                     Dim mObjCatalogoExternal As New WELVAVEX.Catalogos.TCliente(_Transaccion_Lealtad.Conexion)
                     If (mObjCatalogoExternal.Consulta_Socio_Lealtad_Id(mObjCatalogoInternal.Col.Socio_Id)) Then
                         Cliente_Consulta_Socio_Lealtad_Id = mObjCatalogoExternal.RegSocio
@@ -198,6 +197,7 @@ Partial Public Class TCatalogo
             Cliente_Consulta_Socio_Lealtad_Id.Msg_Error = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            _Transaccion_Lealtad.Conexion.Close()
         End Try
     End Function
 
@@ -222,6 +222,7 @@ Partial Public Class TCatalogo
             Cliente_Consulta_Socio_Lealtad.Msg_Error = ex.Message
         Finally
             _Transaccion.Conexion.Close()
+            _Transaccion_Lealtad.Conexion.Close()
         End Try
 
     End Function
