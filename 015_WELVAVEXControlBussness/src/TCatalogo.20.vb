@@ -373,9 +373,7 @@ Partial Public Class TCatalogo
                 Impuesto_ObtenerListaXTipoCliente = GenereDSError("Conecion invalida")
             End If
         Catch ex As Exception
-            ' An exception here yields Nothing rather than an error DataSet. Callers must check
-            ' for Nothing as well as for the error DataSet from the Else branch.
-            Impuesto_ObtenerListaXTipoCliente = Nothing
+            Impuesto_ObtenerListaXTipoCliente = GenereDSError(ex.Message)
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
