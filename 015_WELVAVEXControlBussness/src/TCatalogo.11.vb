@@ -523,10 +523,12 @@ Inherits TControlBusiness
                 Dim x As New WELVAVEX.Catalogos.TArticuloXSucursal(_Transaccion.Conexion)
                 x.Col.Emp_Id = pEmp_Id
                 x.Col.Suc_Id = pSuc_Id
-                ' When validation fails or Verifica_Articulos_Ajuste_Costos returns False, the
-                ' result is Nothing. Only an exception yields an error dataset.
+                ' When validation fails, the result is Nothing. A False result from
+                ' Verifica_Articulos_Ajuste_Costos or an exception yields an error dataset.
                 If x.Verifica_Articulos_Ajuste_Costos(pDsArticulos_Ajuste_Costo) Then
                     Verifica_Articulos_Ajuste_Costos = x.Data
+                Else
+                    Verifica_Articulos_Ajuste_Costos = GenereDSError(x.MSG_Error)
                 End If
                 x = Nothing
             End If

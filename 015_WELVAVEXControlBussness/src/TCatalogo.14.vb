@@ -465,12 +465,14 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim _Table As New TFichaArticulo(_Transaccion.Conexion)
                 _Table.Data = pDatos
-                ' If the connection is invalid or Insert returns False, the result is Nothing with
-                ' no error DataSet. Only an exception produces a DataSet from GenereDSError.
+                ' If the connection is invalid, the result is Nothing with no error DataSet. A
+                ' False result from Insert or an exception produces a DataSet from GenereDSError.
                 If _Table.Insert Then
                     ' The returned DataSet is the table's Data after Insert, not the caller's
                     ' pDatos reference as passed in.
                     Ds = _Table.Data
+                Else
+                    Ds = GenereDSError(_Table.MSG_Error)
                 End If
             End If
         Catch ex As Exception
@@ -487,10 +489,12 @@ Partial Public Class TCatalogo
             If ValidarConexion(pConexion) Then
                 Dim _Table As New TFichaArticulo(_Transaccion.Conexion)
                 _Table.Data = pDatos
-                ' This follows the same rule as Ficha_Articulo_Insertar: Nothing on a refused
-                ' insert or invalid connection, and an error DataSet only on an exception.
+                ' This follows the same rule as Ficha_Articulo_Insertar: Nothing on an invalid
+                ' connection, and an error DataSet on a refused insert or an exception.
                 If _Table.Insert_Inv_Web Then
                     Ds = _Table.Data
+                Else
+                    Ds = GenereDSError(_Table.MSG_Error)
                 End If
             End If
         Catch ex As Exception

@@ -667,9 +667,9 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' Unlike the other DataSet methods, an invalid connection or a False result from the
-    ''' lookup returns Nothing, not an error DataSet. Only an exception produces GenereDSError,
-    ''' so callers must test for Nothing before reading tables.
+    ''' Unlike the other DataSet methods, an invalid connection returns Nothing, not an error
+    ''' DataSet. A False result from the lookup or an exception produces GenereDSError, so callers
+    ''' must test for Nothing before reading tables.
     ''' </summary>
     Public Function SubDocumento_GetSubDocumento_Tipo_Consecutivo(ByVal pConexion As String) As DataSet
         Dim bus As DataSet = Nothing
@@ -678,6 +678,8 @@ Partial Public Class TCatalogo
                 Dim Obj As New TSubDocumento(Me._Transaccion.Conexion)
                 If Obj.GetSubDocumento_Tipo_Consecutivo() Then
                     bus = Obj.Data
+                Else
+                    bus = GenereDSError(Obj.MSG_Error)
                 End If
             End If
         Catch ex As Exception
