@@ -338,7 +338,7 @@ Partial Public Class TCatalogo
     ''' Inserts the tax identification record and copies the identification onto the entity chosen
     ''' by pParametros.TipoElemento, all in one transaction. Every failure becomes an exception, so
     ''' the Catch rolls back the whole unit and returns the message. Success returns "". A failed
-    ''' connection check also returns "", with nothing written.
+    ''' connection check returns "Conexion invalid!", with nothing written.
     ''' </summary>
     Public Function FE_Insertar_Identificacion_Tributaria(ByVal pConexion As String, ByVal pIdentificacionTributaria As TRegFE_Identificacion_Tributaria, ByVal pParametros As ParamFilter) As String
         FE_Insertar_Identificacion_Tributaria = ""
@@ -407,6 +407,8 @@ Partial Public Class TCatalogo
                 ' Reached only after the insert and the matching cedula update have both
                 ' succeeded.
                 _Transaccion.Commit()
+            Else
+                FE_Insertar_Identificacion_Tributaria = "Conexion invalid!"
             End If
         Catch ex As Exception
             ' Undoes the tax record and any cedula change made before the failure.
@@ -420,7 +422,7 @@ Partial Public Class TCatalogo
     ''' <summary>
     ''' Same flow as the insert, but the record is modified, not inserted. Emp_Id is taken from
     ''' pIdentificacionTributaria as passed, not from pParametros. A failed connection check returns
-    ''' "", the same as success.
+    ''' "Conexion invalid!".
     ''' </summary>
     Public Function FE_Modificar_Identificacion_Tributaria(ByVal pConexion As String, ByVal pIdentificacionTributaria As TRegFE_Identificacion_Tributaria, ByVal pParametros As ParamFilter) As String
         FE_Modificar_Identificacion_Tributaria = ""
@@ -475,6 +477,8 @@ Partial Public Class TCatalogo
 
                 ' Reached only after both writes succeeded. Any earlier throw rolls back both.
                 _Transaccion.Commit()
+            Else
+                FE_Modificar_Identificacion_Tributaria = "Conexion invalid!"
             End If
         Catch ex As Exception
             _Transaccion.RollBack()

@@ -243,8 +243,6 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
         Try
             Dim lista As List(Of TRegArticulo) = New List(Of TRegArticulo)
             Dim listaDet As New List(Of TRegArticuloAtributoDetalle)
-            ' Unlike the update methods, an invalid connection leaves the result as "" here. That
-            ' is the same value a full success returns.
             If Me.ValidarConexion(pConexion) Then
                 Dim tabla As New TArticulo(Me._Transaccion.Conexion)
                 lista = tabla.Lista_Variaciones(pParam)
@@ -256,6 +254,8 @@ Partial Public Class TCatalogo : Inherits TControlBusiness
                         resultado = tabla.MSG_Error
                     End If
                 Next
+            Else
+                resultado = "Conexion invalid!"
             End If
 
         Catch ex As Exception
