@@ -661,24 +661,27 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' There is no Try here. An exception from ValidarConexion or List reaches the caller instead
+    ''' There is no Catch here. An exception from ValidarConexion or List reaches the caller instead
     ''' of being turned into an error data set.
     ''' </summary>
     Public Function TipoGasto_List(ByVal pConexion As String, ByVal pParam As ParamFilter) As DataSet
         Dim vResultado As DataSet = Nothing
         ' On success this returns o.Data. A false from List or an invalid connection returns
         ' GenereDSError with the message.
-        If ValidarConexion(pConexion) Then
-            Dim o As New TTipoGasto(_Transaccion.Conexion)
-            If o.List(pParam) Then
-                vResultado = o.Data
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim o As New TTipoGasto(_Transaccion.Conexion)
+                If o.List(pParam) Then
+                    vResultado = o.Data
+                Else
+                    vResultado = GenereDSError(o.MSG_Error)
+                End If
             Else
-                vResultado = GenereDSError(o.MSG_Error)
+                vResultado = GenereDSError("Conexion invalid!")
             End If
-        Else
-            vResultado = GenereDSError("Conexion invalid!")
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return vResultado
     End Function
 

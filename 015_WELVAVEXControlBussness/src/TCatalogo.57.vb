@@ -649,7 +649,7 @@ Partial Public Class TCatalogo
 
     ''' <summary>
     ''' Returns 1 January 1900 when the connection check fails, so that date means no lookup was
-    ''' made, not an expiry. With no Try block, an exception from the check or the lookup
+    ''' made, not an expiry. With no Catch block, an exception from the check or the lookup
     ''' reaches the caller.
     ''' </summary>
     Public Function Buscar_Lote_Fecha_Vencimiento(pConexion As String, pEmp_Id As Integer, pArticulo_Id As String, pLote As String) As Date
@@ -657,18 +657,21 @@ Partial Public Class TCatalogo
         Dim Result As DateTime
         Dim Resul_ As New DateTime(1900, 1, 1)
 
-        If ValidarConexion(pConexion) Then
-            Dim Obj As New TDataMatrix(_Transaccion.Conexion)
-            ' Article and lot are set on Col, while the company Id is passed to the lookup as
-            ' an argument.
-            Obj.Col.Articulo_Id = pArticulo_Id
-            Obj.Col.Lote = pLote
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim Obj As New TDataMatrix(_Transaccion.Conexion)
+                ' Article and lot are set on Col, while the company Id is passed to the lookup as
+                ' an argument.
+                Obj.Col.Articulo_Id = pArticulo_Id
+                Obj.Col.Lote = pLote
 
-            Result = Obj.Buscar_Lote_Fecha_Vencimiento(pEmp_Id)
-        Else
-            Result = Resul_
-        End If
-        _Transaccion.Conexion.Close()
+                Result = Obj.Buscar_Lote_Fecha_Vencimiento(pEmp_Id)
+            Else
+                Result = Resul_
+            End If
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
 
 
         Return Result

@@ -48,24 +48,27 @@ Partial Public Class TCatalogo
     End Function
 
     ''' <summary>
-    ''' This has no Try block, unlike its neighbours, so an exception from the data layer reaches
+    ''' This has no Catch block, unlike its neighbours, so an exception from the data layer reaches
     ''' the caller. Failures come back as an error DataSet from GenereDSError instead of Nothing.
     ''' </summary>
     Public Function List_Dependencia(pConexion As String, pBD_Id As Integer, pTabla_Id As Integer) As DataSet
         Dim ds As DataSet = Nothing
-        If ValidarConexion(pConexion) Then
-            Dim _objeto As New TCargaXTabla(_Transaccion.Conexion)
-            _objeto.Col.BD_Id = pBD_Id
-            _objeto.Col.Tabla_Id = pTabla_Id
-            If _objeto.List_Dependencia() Then
-                ds = _objeto.Data
+        Try
+            If ValidarConexion(pConexion) Then
+                Dim _objeto As New TCargaXTabla(_Transaccion.Conexion)
+                _objeto.Col.BD_Id = pBD_Id
+                _objeto.Col.Tabla_Id = pTabla_Id
+                If _objeto.List_Dependencia() Then
+                    ds = _objeto.Data
+                Else
+                    ds = GenereDSError(_objeto.MSG_Error)
+                End If
             Else
-                ds = GenereDSError(_objeto.MSG_Error)
+                ds = GenereDSError("Conexión inválida")
             End If
-        Else
-            ds = GenereDSError("Conexión inválida")
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return ds
     End Function
 
