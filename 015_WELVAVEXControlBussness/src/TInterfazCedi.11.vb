@@ -380,7 +380,7 @@ Partial Public Class TInterfazCedi
             ' The control row is removed only after the count is applied, so a failed apply leaves
             ' it to be seen again.
             If Not pInterfaz.Remove_Control_Entrega_SQL(pDrControl) Then
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
                 Throw New Exception(pInterfaz.MSG_Error)
             End If
 

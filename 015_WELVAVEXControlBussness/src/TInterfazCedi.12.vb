@@ -72,11 +72,12 @@ Partial Public Class TInterfazCedi
                 oOrdenLocal.Col = pInterfazMasiva.ColsOrden
                 oOrdenLocal.Col.Usuario_Anula = 3
                 oOrdenLocal.AnularOrdenInterCompany()
-                Throw New Exception(_MsgError)
+                Throw New Exception(pInterfazMasiva.MSG_Error)
             End If
 
             If pInterfazMasiva.Data.Tables("Detalle").Rows.Count <= 0 Then
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                _MsgError = "La orden no tiene detalle, no se puede procesar."
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
                 Dim oOrdenLocal As New WELVAVEX.Inventario.TOrdenLocal(_Transaccion.Conexion)
                 oOrdenLocal.Col = pInterfazMasiva.ColsOrden
                 oOrdenLocal.Col.Usuario_Anula = 3
@@ -110,8 +111,8 @@ Partial Public Class TInterfazCedi
 
             ' The control row is removed only once the order, count and receipt all exist.
             If Not pInterfaz.Remove_Control_Entrega_SQL(pDrControl) Then
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
-                Throw New Exception(_MsgError)
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
+                Throw New Exception(pInterfaz.MSG_Error)
             End If
 
             ' FilterBIT keeps its company, branch, warehouse and reference. Only the Id changes,

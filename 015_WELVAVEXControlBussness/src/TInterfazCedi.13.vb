@@ -99,8 +99,8 @@ Partial Public Class TInterfazCedi
                 ' insert succeeded.
                 If pOrdenRegular Then
                     If Not _Interfaz.Remove_Control_Entrega_SQL(_DrControl) Then
-                        _Interfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, _DrControl)
-                        Throw New Exception(_MsgError)
+                        _Interfaz.Modify_Mensaja_Error_Control_SQL(_Interfaz.MSG_Error, _DrControl)
+                        Throw New Exception(_Interfaz.MSG_Error)
                     End If
                 End If
 

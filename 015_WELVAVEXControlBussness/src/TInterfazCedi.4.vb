@@ -249,7 +249,7 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                         ' below are not run.
                         If pInterfazMasiva.MSG_Error.Contains("Violation of PRIMARY KEY") Then
                             If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, "") Then
-                                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
+                                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
                                 ' The throw goes to the Catch below, which records the message
                                 ' and returns False.
                                 Throw New Exception(pInterfaz.MSG_Error)

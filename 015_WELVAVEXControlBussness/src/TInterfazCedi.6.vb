@@ -225,7 +225,7 @@ Partial Public Class TInterfazCedi
                     End If
 
                     If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, "") Then
-                        pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
+                        pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
                         Throw New Exception(pInterfaz.MSG_Error)
                     End If
 
@@ -381,7 +381,7 @@ Partial Public Class TInterfazCedi
             End If
 
             If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, "") Then
-                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
+                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
                 Throw New Exception(pInterfaz.MSG_Error)
             End If
             ' The log entry is keyed by the count id and carries the Referencia2 value used by the

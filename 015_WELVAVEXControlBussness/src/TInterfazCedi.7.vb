@@ -134,8 +134,8 @@ Partial Public Class TInterfazCedi
 
             ' The control row is removed only after order, count and receipt all succeeded.
             If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, pInterfaz.Data.Tables("LORLEREN_SELTAVEX_ENV_ENTREGA").Rows(0)("Tipo_Pedido")) Then
-                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
-                Throw New Exception(_MsgError)
+                pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
+                Throw New Exception(pInterfaz.MSG_Error)
             End If
 
             Return True

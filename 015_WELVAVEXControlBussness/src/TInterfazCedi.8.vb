@@ -87,8 +87,8 @@ Partial Public Class TInterfazCedi
                     ' control row stays.
                     If pOrdenRegular Then
                         If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, "") Then
-                            pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
-                            Throw New Exception(_MsgError)
+                            pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
+                            Throw New Exception(pInterfaz.MSG_Error)
                         End If
                     End If
 

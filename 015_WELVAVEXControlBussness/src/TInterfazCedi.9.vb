@@ -271,8 +271,8 @@ Partial Public Class TInterfazCedi
             'Procedimiento que Remueve el registro del control de sincronización.
             If Not pInterfaz.Remove_Control_Entrega_SQL(pDrControl) Then
                 'Marcando el control con error ya que no se pudo remover
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
-                Throw New Exception(_MsgError)
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
+                Throw New Exception(pInterfaz.MSG_Error)
             End If
             ' Reuses the filter from the duplicate check and adds the order id for the success
             ' log entry.
