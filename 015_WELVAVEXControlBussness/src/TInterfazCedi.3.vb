@@ -68,11 +68,11 @@ Partial Public Class TInterfazCedi
             ' Order matters. The interface send comes first, then state EN, then history, then
             ' queue removal. A later failure does not undo the send that already happened.
             If Not mInterfaz.Enviar_Control_Pedido_SELTAVEX Then Throw New Exception(mInterfaz.MSG_Error)
-            If Not pPedido.Modificar_Estado_Interfaz("EN") Then Throw New Exception(_MsgError)
+            If Not pPedido.Modificar_Estado_Interfaz("EN") Then Throw New Exception(pPedido.MSG_Error)
             If Not pCola.Insert_Hist Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(pCola.MSG_Error)
             End If
-            If Not pCola.Remove Then Throw New Exception(_MsgError)
+            If Not pCola.Remove Then Throw New Exception(pCola.MSG_Error)
         Catch ex As Exception
             _MsgError = ex.Message
             flag = False
@@ -145,11 +145,11 @@ Partial Public Class TInterfazCedi
                 .Add(mDTDevolucion)
             End With
             If Not mInterfaz.Enviar_Control_Devolucion_SELTAVEX Then Throw New Exception(mInterfaz.MSG_Error)
-            If Not pMov.Modificar_Estado_Interfaz("EN") Then Throw New Exception(_MsgError)
+            If Not pMov.Modificar_Estado_Interfaz("EN") Then Throw New Exception(pMov.MSG_Error)
             If Not pCola.Insert_Hist Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(pCola.MSG_Error)
             End If
-            If Not pCola.Remove Then Throw New Exception(_MsgError)
+            If Not pCola.Remove Then Throw New Exception(pCola.MSG_Error)
         Catch ex As Exception
             _MsgError = ex.Message
             flag = False
