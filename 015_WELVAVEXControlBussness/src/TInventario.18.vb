@@ -161,25 +161,27 @@ Partial Public Class TInventario
     Public Function Inv_Demanda_Insert(ByVal pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pDatos As DataSet) As String
         Dim result As String = ""
 
-        If ValidarConexion(pConexion) Then
+        Try
+            If ValidarConexion(pConexion) Then
 
-            Dim oData As New TDemanda(_Transaccion.Conexion)
-            oData.Col.Emp_Id = pEmp_Id
-            oData.Col.Suc_Id = pSuc_Id
+                Dim oData As New TDemanda(_Transaccion.Conexion)
+                oData.Col.Emp_Id = pEmp_Id
+                oData.Col.Suc_Id = pSuc_Id
 
-            oData.Data = pDatos
+                oData.Data = pDatos
 
-            If Not oData.Insert() Then
-                result = oData.MSG_Error
+                If Not oData.Insert() Then
+                    result = oData.MSG_Error
+                End If
+            Else
+                ' The invalid-connection text differs between methods: some return "Conexion invalid!"
+                ' and others "Conexión inválida!". A caller matching the literal text must accept
+                ' both.
+                result = "Conexion invalid!"
             End If
-        Else
-            ' The invalid-connection text differs between methods: some return "Conexion invalid!"
-            ' and others "Conexión inválida!". A caller matching the literal text must accept
-            ' both.
-            result = "Conexion invalid!"
-        End If
-
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
 
         Return result
 

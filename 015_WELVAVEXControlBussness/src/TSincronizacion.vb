@@ -76,22 +76,25 @@ Public Class TSincronizacion
 
 
     ''' <summary>
-    ''' There is no Try here, so an exception from Insert reaches the caller instead of coming
-    ''' back as text.
+    ''' There is no Catch here, so an exception from Insert reaches the caller instead of coming
+    ''' back as text, after Close runs in the Finally.
     ''' </summary>
     Public Function Sincr_BitacoraConteos(ByVal pConexion As String, ByVal pDatos As AccesoTablas.TRegBitacoraConteoTablas) As String
         Dim lMsgError As String = ""
-        If ValidarConexion(pConexion) = True Then
-            Dim lConteoTablas As New WELVAVEX.Facturacion.TBitacoraConteoTablas(_Transaccion.Conexion)
-            'Asignar datos
-            lConteoTablas.Col = pDatos
-            If lConteoTablas.Insert = False Then
-                lMsgError = lConteoTablas.MSG_Error
+        Try
+            If ValidarConexion(pConexion) = True Then
+                Dim lConteoTablas As New WELVAVEX.Facturacion.TBitacoraConteoTablas(_Transaccion.Conexion)
+                'Asignar datos
+                lConteoTablas.Col = pDatos
+                If lConteoTablas.Insert = False Then
+                    lMsgError = lConteoTablas.MSG_Error
+                End If
+            Else
+                lMsgError = "Conexión inválida!"
             End If
-        Else
-            lMsgError = "Conexión inválida!"
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return lMsgError
     End Function
 
@@ -746,18 +749,21 @@ Public Class TSincronizacion
     End Function
 
     ''' <summary>
-    ''' Returns Nothing when the connection is invalid or the query fails. There is no Try here,
-    ''' so exceptions reach the caller.
+    ''' Returns Nothing when the connection is invalid or the query fails. There is no Catch here,
+    ''' so exceptions reach the caller after Close runs in the Finally.
     ''' </summary>
     Public Function Sincronizacion_ServerToLocal_Data(ByVal pConexion As String, ByVal pTabla As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer, ByVal pCaja_id As Integer, ByVal pBodega_Id As Integer, ByVal pIntento As Integer, ByVal pTablaCampos As String, ByVal pObtenerCantidad As Boolean) As DataSet
         Dim lDs As DataSet = Nothing
-        If ValidarConexion(pConexion) = True Then
-            Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
-            If lPrecio.Sincronizacion_ServerToLocal_Data(pTabla, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos, pObtenerCantidad) = True Then
-                lDs = lPrecio.Data
+        Try
+            If ValidarConexion(pConexion) = True Then
+                Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
+                If lPrecio.Sincronizacion_ServerToLocal_Data(pTabla, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos, pObtenerCantidad) = True Then
+                    lDs = lPrecio.Data
+                End If
             End If
-        End If
-        _Transaccion.Conexion.Close()
+        Finally
+            _Transaccion.Conexion.Close()
+        End Try
         Return lDs
     End Function
 
