@@ -560,7 +560,7 @@ Partial Public Class TInventario
 
     ''' <summary>
     ''' This opens a register with the closing record supplied by the caller. Error text comes from
-    ''' Apertura or from an exception.
+    ''' Apertura, "Conexión inválida!" or an exception.
     ''' </summary>
     Public Function OperacionCaja_Apertura(ByVal pConexion As String, pCajaCierre As WELVAVEX.AccesoTablas.TRegCajaCierre) As String
         Dim str As String = ""
@@ -571,6 +571,8 @@ Partial Public Class TInventario
 
                 If Not caja.Apertura() Then _
                     str = caja.MSG_Error
+            Else
+                str = "Conexión inválida!"
             End If
         Catch ex As System.Exception
             str = ex.Message
