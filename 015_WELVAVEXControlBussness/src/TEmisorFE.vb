@@ -78,7 +78,7 @@ Public Class TEmisorFE
             Dim mDat = New FacturacionElectronica.TEmisor_FE(_Transaccion_FE.Conexion, _Transaccion.Conexion)
             rsp = mDat.Lista(pParam)
         Catch ex As Exception
-            rsp = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
             _Transaccion_FE.Conexion.Close()

@@ -126,7 +126,7 @@ Partial Public Class TExpress
                 lista = Nothing
             End If
         Catch ex As Exception
-            lista = Nothing
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
