@@ -95,8 +95,8 @@ Public Class TFacturaElectronica
     ''' <returns></returns>
     ''' <remarks></remarks> 
     Public Function Procesa_Cola_Contingencia() As Boolean
-        ' Always returns this initial value. Per-row outcomes are recorded only in the queue
-        ' and history tables.
+        ' True when the queue was read and every row was sent; per-row outcomes are also recorded
+        ' in the queue and history tables.
         Dim _Resultado As Boolean = False
 
         Dim _Cola As New TQuery(_Transaccion.Conexion)
@@ -117,6 +117,7 @@ Public Class TFacturaElectronica
         ' failed row does not block the rest.
         _Cola.OrdenBy(New TField("Cola_id"), TipoOrden.Ascendente)
         If _Cola.Open Then
+            _Resultado = True
             If _Cola.Data.Rows.Count > 0 Then
                 For Each Row As DataRow In _Cola.Data.Rows
                     'Se inserta la factura electrónica.
@@ -148,10 +149,12 @@ Public Class TFacturaElectronica
                         Else
                             'Se actualiza la cola.
                             Actualizo_Cola_Actual(Row)
+                            _Resultado = False
                         End If
                         _Transaccion.Commit()
                     Catch ex As Exception
                         _Transaccion.RollBack()
+                        _Resultado = False
                         'No se hace nada, se dejan los datos tal cual están en cola.
                     End Try
                 Next
