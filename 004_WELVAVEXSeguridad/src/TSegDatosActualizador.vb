@@ -426,7 +426,7 @@ Public Class TSegDatosActualizador
             Return CLng(mSql.Data.Rows(0).Item("Maximo") + 1)
          End If
       Else
-         Return 1
+         Throw New Exception(mSql.MSG_Error)
       End If
    End Function
 

@@ -1312,7 +1312,7 @@ Namespace WELVAVEX.Seguridad
         ''' <summary>
         ''' Gives the next Opcion_Id within the current Modulo_Id and Menu_Id as MAX + 1. With
         ''' options 1, 2 and 5 it returns 6, so gaps are not reused. An empty menu gives a null MAX
-        ''' and returns 1, and a failed query also returns 1.
+        ''' and returns 1, and a failed query raises its error.
         ''' </summary>
         Protected Overrides Function GetNext_Identity() As Long
             Dim MiComando As New TQuery(_Transaccion.Conexion)
@@ -1328,7 +1328,7 @@ Namespace WELVAVEX.Seguridad
                     Return MiComando.Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(MiComando.MSG_Error)
             End If
         End Function
 #Region "PROCEDIMIENTOS PRIVADOS"

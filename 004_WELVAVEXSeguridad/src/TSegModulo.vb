@@ -849,7 +849,7 @@ Namespace WELVAVEX.Seguridad
                     Return pQuery.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(pQuery.MSG_Error)
             End If
         End Function
 
@@ -869,7 +869,7 @@ Namespace WELVAVEX.Seguridad
                     Return pQuery.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(pQuery.MSG_Error)
             End If
         End Function
 

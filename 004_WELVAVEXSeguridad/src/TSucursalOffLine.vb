@@ -654,9 +654,7 @@ Namespace WELVAVEX.Seguridad
                     Return Sql.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                ' A failed query also returns 1, the same as an empty table. The caller cannot
-                ' tell the two cases apart.
-                Return 1
+                Throw New Exception(Sql.MSG_Error)
             End If
         End Function
 

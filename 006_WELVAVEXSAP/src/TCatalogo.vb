@@ -1556,7 +1556,7 @@ Public Class TCatalogo
 	Private Function GetNext_IdentityBanco(ByVal pEmpresa As Integer) As Long
 
 		' The largest Banco_Id of the company plus one, for example 12 gives 13. MAX over no rows
-		' returns a single NULL, which maps to 1, and a failed query also gives 1.
+		' returns a single NULL, which maps to 1, and a failed query raises its error.
 		Dim lQry As New TQuery(_Transaccion.Conexion)
 
 		lQry.Selected(New TMax(New TField("A", "Banco_Id"), "Maximo"))
@@ -1570,7 +1570,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1594,7 +1594,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1618,7 +1618,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1642,7 +1642,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1662,7 +1662,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1686,7 +1686,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1711,7 +1711,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function
@@ -1736,7 +1736,7 @@ Public Class TCatalogo
 				Return lQry.Data.Rows(0).Item("Maximo") + 1
 			End If
 		Else
-			Return 1
+			Throw New Exception(lQry.MSG_Error)
 		End If
 
 	End Function

@@ -1218,7 +1218,7 @@ Public Class TSugeridoDetalle
 
     ''' <summary>
     ''' Next Linea_Id within the company and suggested order is the current maximum plus 1.
-    ''' Example: maximum 7 gives 8. A suggested order without lines, or a failed query, gives 1.
+    ''' Example: maximum 7 gives 8. A suggested order without lines gives 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Qry As New TQuery(_Transaccion.Conexion)
@@ -1233,7 +1233,7 @@ Public Class TSugeridoDetalle
                 GetNext_Identity = (Qry.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            GetNext_Identity = 1
+            Throw New Exception(Qry.MSG_Error)
         End If
     End Function
 

@@ -198,7 +198,7 @@ Public Class TArchivo
     End Sub
 
     ''' <summary>
-    ''' Returns the maximum plus one, or 1 when the maximum is NULL or the query fails. For example,
+    ''' Returns the maximum plus one, or 1 when the maximum is NULL; a failed query raises. For example,
     ''' a maximum of 7 gives 8. Insert does not use this and takes its number from the branch
     ''' counter.
     ''' </summary>
@@ -220,7 +220,7 @@ Public Class TArchivo
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 

@@ -720,7 +720,7 @@ Public Class TCampoCustom
 
     ''' <summary>
     ''' Numbers fields per company and table: the highest Campo_Id plus 1. Existing ids 1, 2 and 4
-    ''' give 5, and no rows give 1. A failed query also returns 1.
+    ''' give 5, and no rows give 1. A failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Qry As New TQuery(_Transaccion.Conexion)
@@ -735,7 +735,7 @@ Public Class TCampoCustom
                 Return 1
             End If
         Else
-            Return 1
+            Throw New Exception(Qry.MSG_Error)
         End If
     End Function
 #End Region

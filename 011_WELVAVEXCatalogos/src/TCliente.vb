@@ -1754,7 +1754,7 @@ Public Class TCliente
 
     ''' <summary>
     ''' Next id is the company's highest Cliente_Id plus one; a highest of 30000045 gives 30000046.
-    ''' It returns 1 when the company has no clients or the query fails. Insert here draws ids from
+    ''' It returns 1 when the company has no clients; a failed query raises. Insert here draws ids from
     ''' the chain counter instead.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -1771,7 +1771,7 @@ Public Class TCliente
                 Return _SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(_SQL.MSG_Error)
         End If
 
     End Function

@@ -353,15 +353,14 @@ Public Class TClienteXArticulo
         Q.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
 
         If Q.Open Then
-            ' MAX over no rows comes back as NULL, so the first id is 1. A failed query also
-            ' returns 1.
+            ' MAX over no rows comes back as NULL, so the first id is 1.
             If IsDBNull(Q.Data.Rows(0)("Maximo")) Then
                 Return 1
             Else
                 Return Q.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Q.MSG_Error)
         End If
     End Function
 

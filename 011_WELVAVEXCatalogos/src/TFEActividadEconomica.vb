@@ -165,8 +165,7 @@ Public Class TFEActividadEconomica
                 Return Instruccion.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1 rather than an error.
-            Return 1
+            Throw New Exception(Instruccion.MSG_Error)
         End If
     End Function
 End Class

@@ -196,7 +196,7 @@ Public Class TImagenFS
                 Return _vSql.Data.Rows(0).Item("Maximo")
             End If
         Else
-            Return 1
+            Throw New Exception(_vSql.MSG_Error)
         End If
     End Function
 

@@ -452,9 +452,7 @@ Public Class TNauca_x_Pais : Inherits TManagerTable
                 Return SQl.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also yields 1, and _MsgError is left unchanged. A caller cannot tell
-            ' this case apart from an empty table.
-            Return 1
+            Throw New Exception(SQl.MSG_Error)
         End If
 
     End Function

@@ -1157,7 +1157,7 @@ Public Class TPVAlerta
 
     ''' <summary>
     ''' The next id is the company's highest PV_Alerta_Id plus one; for example, 41 gives 42. It is
-    ''' 1 when the company has no alerts (MAX returns NULL) or when the query fails.
+    ''' 1 when the company has no alerts (MAX returns NULL); a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Object_Query As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -1171,7 +1171,7 @@ Public Class TPVAlerta
                 Return CType(Object_Query, WELVAVEX.AccesoDatos.TSql).Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Object_Query.MSG_Error)
         End If
     End Function
 End Class

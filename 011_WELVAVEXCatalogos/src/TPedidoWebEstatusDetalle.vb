@@ -205,8 +205,6 @@ Public Class TPedidoWebEstatusDetalle : Inherits TManagerTable
         Max.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
         Max.Where(New TField("A", "Prefactura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Prefactura_id))
         Max.Where(New TField("A", "Pedidoweb_id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedidoweb_id))
-        ' If the query fails, this also returns 1, so a failed read looks the same as an empty
-        ' set.
         If Max.Open Then
             If IsDBNull(Max.Data.Rows(0)("Maximo")) Then
                 Return 1
@@ -215,7 +213,7 @@ Public Class TPedidoWebEstatusDetalle : Inherits TManagerTable
                 Return Max.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Max.MSG_Error)
         End If
     End Function
 

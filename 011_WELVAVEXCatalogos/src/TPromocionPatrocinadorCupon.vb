@@ -735,7 +735,7 @@ Public Class TPromocionPatrocinadorCupon
 
     ''' <summary>
     ''' Returns the company's highest id plus one, for example a maximum of 7 gives 8. It returns 1
-    ''' when the company has no rows or the query fails.
+    ''' when the company has no rows; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion())
@@ -751,7 +751,7 @@ Public Class TPromocionPatrocinadorCupon
                 Return Query.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 

@@ -222,7 +222,7 @@ Public Class TPromocionVolumenCliente
     ''' Next promotion number for the company in _Cols.Emp_Id: the highest Promocion_Id in
     ''' Promocion_Volumen_Cliente for that company plus one. For example, a maximum of 7 gives 8.
     ''' When the company has no rows, MAX is NULL and the result is 1. A query that fails to open
-    ''' also gives 1.
+    ''' raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim consec As New TQuery(_Transaccion.Conexion)
@@ -237,7 +237,7 @@ Public Class TPromocionVolumenCliente
                 GetNext_Identity = consec.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            GetNext_Identity = 1
+            Throw New Exception(consec.MSG_Error)
         End If
     End Function
 

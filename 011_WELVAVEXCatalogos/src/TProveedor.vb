@@ -663,7 +663,7 @@ Public Class TProveedor
 
     ''' <summary>
     ''' Gives the company-wide maximum Prov_Id plus one, ignoring chain ranges. For example, a
-    ''' maximum of 30000042 gives 30000043. An empty table and a failed query both give 1. Insert
+    ''' maximum of 30000042 gives 30000043. An empty table gives 1; a failed query raises. Insert
     ''' does not call this; it numbers from the chain counter instead.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -683,7 +683,7 @@ Public Class TProveedor
                 Return Consulta.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(Consulta.MSG_Error)
         End If
     End Function
 

@@ -268,7 +268,7 @@ Public Class TProveedorDescuentoCalculo
 
     ''' <summary>
     ''' Next supplier Id comes from the Proveedor table, not this one: highest Prov_id for the
-    ''' company plus one. A maximum of 41 gives 42. No suppliers, or a failed query, gives 1.
+    ''' company plus one. A maximum of 41 gives 42. No suppliers gives 1; a failed query raises.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim cmd As New TQuery(_Transaccion.Conexion)
@@ -286,7 +286,7 @@ Public Class TProveedorDescuentoCalculo
                 Return cmd.Data.Rows(0)("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(cmd.MSG_Error)
         End If
     End Function
 

@@ -770,8 +770,8 @@ Public Class TSucursalResolucion
     End Function
 
     ''' <summary>
-    ''' Same numbering as GetNext_Identity, but it catches errors. It returns -1 on exception,
-    ''' and 1 for an empty branch or a failed query. With a maximum of 12 it returns 13.
+    ''' Same numbering as GetNext_Identity, but it catches errors. It returns -1 on a failed query
+    ''' or an exception, and 1 for an empty branch. With a maximum of 12 it returns 13.
     ''' </summary>
     Public Function ConsultarMaxDetalleIdResolucion() As Int64
         Try
@@ -789,7 +789,7 @@ Public Class TSucursalResolucion
                     Return SQL.Data.Rows(0).Item("Maximo") + 1
                 End If
             Else
-                Return 1
+                Throw New Exception(SQL.MSG_Error)
             End If
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)

@@ -627,8 +627,7 @@ Public Class TTransferenciaBancaria
 
     ''' <summary>
     ''' Computes the next Id per company as the highest existing value plus one. It returns 1 when
-    ''' the company has no rows, because MAX then yields NULL, and also returns 1 when the query
-    ''' fails.
+    ''' the company has no rows, because MAX then yields NULL; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
@@ -643,7 +642,7 @@ Public Class TTransferenciaBancaria
                 Return SQL.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(SQL.MSG_Error)
         End If
 
     End Function

@@ -275,8 +275,7 @@ Public Class TValuacion_Inventario
                 Return CLng(mSql.Data.Rows(0).Item("Maximo") + 1)
             End If
         Else
-            ' A failed query also yields 1 instead of raising an error.
-            Return 1
+            Throw New Exception(mSql.MSG_Error)
         End If
     End Function
 

@@ -261,7 +261,7 @@ Public Class TValuacion_Inventario_Resumen
 
     ''' <summary>
     ''' Returns the stored maximum plus one. With no matching row the maximum is DBNull and the
-    ''' result is 1, and a failed query also gives 1. For example, a maximum of 7 yields 8.
+    ''' result is 1, and a failed query raises its error. For example, a maximum of 7 yields 8.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Query As New TQuery(_Transaccion.Conexion)
@@ -276,7 +276,7 @@ Public Class TValuacion_Inventario_Resumen
         If Query.Open Then
             Return If(IsDBNull(Query.Data.Rows(0)("Maximo")), 1, Query.Data.Rows(0)("Maximo") + 1)
         Else
-            Return 1
+            Throw New Exception(Query.MSG_Error)
         End If
 
     End Function

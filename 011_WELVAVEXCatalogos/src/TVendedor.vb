@@ -752,8 +752,7 @@ Public Class TVendedor
                 Return sql.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also returns 1 rather than reporting an error.
-            Return 1
+            Throw New Exception(sql.MSG_Error)
         End If
     End Function
 

@@ -235,7 +235,7 @@ Public Class TVideoKioscoFS
     End Sub
     ''' <summary>
     ''' Returns the current maximum Consecutivo for the kiosk, not the next one. For example, a
-    ''' kiosk holding 1 to 4 gets 4. It returns 1 when the kiosk has no rows or the query fails.
+    ''' kiosk holding 1 to 4 gets 4. It returns 1 when the kiosk has no rows; a failed query raises.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Z As New TQuery(_Transaccion.Conexion)
@@ -249,7 +249,7 @@ Public Class TVideoKioscoFS
                 Return Z.Data.Rows(0).Item("Maximo")
             End If
         Else
-            Return 1
+            Throw New Exception(Z.MSG_Error)
         End If
     End Function
     ''' <summary>
