@@ -17,12 +17,13 @@ Public MustInherit Class TManagerTable
     Protected Overridable Function GetNext_Identity() As Long
     End Function
 
-    ''' <summary>The largest pCampo in pTabla plus one; 1 when the table is empty or the query fails.</summary>
+    ''' <summary>The largest pCampo in pTabla plus one; 1 when the table is empty. A failed query raises its error.</summary>
     Public Function GetNext_Identity(ByVal pTabla As String, ByVal pCampo As String) As Integer
         Dim Qry As New TQuery(_Transaccion.Conexion)
         Qry.Selected(New TMax(New TField("A", pCampo), "Maximo"))
         Qry.From(New TFrom(pTabla, "A"))
-        If Qry.Open() AndAlso Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
+        If Not Qry.Open() Then Throw New Exception(Qry.MSG_Error)
+        If Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
             Return Qry.Data.Rows(0).Item("Maximo") + 1
         End If
         Return 1

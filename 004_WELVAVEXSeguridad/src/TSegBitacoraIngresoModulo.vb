@@ -95,7 +95,7 @@ Public Class TSegBitacoraIngresoModulo : Inherits WELVAVEX.AccesoTablas.TManager
 
     ''' <summary>
     ''' The next id is the highest Bitacora_id for that Modulo_Id plus one, so 41 gives 42. No rows
-    ''' (MAX is NULL) or a failed query both give 1.
+    ''' (MAX is NULL) give 1; a failed query raises its error.
     ''' </summary>
     Private Function GetNext_Bitacora_Id(ByVal pModulo_Id As Integer) As Long
         Dim qMax As New TQuery(Me._Transaccion.Conexion)
@@ -110,7 +110,7 @@ Public Class TSegBitacoraIngresoModulo : Inherits WELVAVEX.AccesoTablas.TManager
                 Return qMax.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(qMax.MSG_Error)
     End Function
     ''' <summary>
     ''' This is the same insert as Insert, but it keeps the caller's _Cols.Fecha, so the entry

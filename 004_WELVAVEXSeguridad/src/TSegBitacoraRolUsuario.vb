@@ -242,7 +242,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
 
     ''' <summary>
     ''' The numbering is table-wide, not per type: the highest Consecutivo plus one, so 250 gives
-    ''' 251. An empty table or a failed query gives 1.
+    ''' 251. An empty table gives 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim qMax As New TQuery(Me._Transaccion.Conexion)
@@ -256,7 +256,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
                 Return qMax.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(qMax.MSG_Error)
     End Function
 End Class
 End Namespace

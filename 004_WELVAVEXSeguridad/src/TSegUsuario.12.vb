@@ -111,8 +111,8 @@ Partial Class TSegUsuario
         Dim _Q_MaxIdProv As TQuery = New TQuery(_Transaccion.Conexion)
         _Q_MaxIdProv.Selected(New TMax(New TField("A", "Usuario_Id"), "Maximo"))
         _Q_MaxIdProv.From(New TFrom("Seg_Usuario", "A", True))
-        ' Next id is MAX + 1, e.g. 41 gives 42; an empty table or a query that fails to open gives
-        ' 1.
+        ' Next id is MAX + 1, e.g. 41 gives 42; an empty table gives 1 and a query that fails to
+        ' open raises its error.
         If _Q_MaxIdProv.Open() Then
             If IsDBNull(_Q_MaxIdProv.Data.Rows(0)("Maximo")) Then
                 Return 1
@@ -120,7 +120,7 @@ Partial Class TSegUsuario
                 Return CType(_Q_MaxIdProv.Data.Rows(0)("Maximo") + 1, Int64)
             End If
         End If
-        Return 1
+        Throw New Exception(_Q_MaxIdProv.MSG_Error)
     End Function
     Private Function BuscarSucursal(ByVal pEmp_id As Int32, ByVal pSuc_id As Int32, ByVal pUsuario_Login As String) As Boolean
         Dim do_Query As New TQuery(_Transaccion.Conexion)
@@ -260,7 +260,7 @@ Partial Class TSegUsuario
                 Return CType(_Q_MaxIdProv.Data.Rows(0)("Maximo") + 1, Int64)
             End If
         End If
-        Return 1
+        Throw New Exception(_Q_MaxIdProv.MSG_Error)
     End Function
 
 

@@ -330,7 +330,8 @@ Public Class TArticuloPrecioFuturo
         Qry.Selected(New TMax(New TField("A", "PF_Id"), "Maximo"))
         Qry.From(New TFrom("Precio_Futuro_Enc", "A", True))
         Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-        If Qry.Open AndAlso Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
+        If Not Qry.Open Then Throw New Exception(Qry.MSG_Error)
+        If Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
             Return Qry.Data.Rows(0).Item("Maximo") + 1
         End If
         Return 1

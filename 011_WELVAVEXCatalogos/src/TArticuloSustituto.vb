@@ -308,8 +308,7 @@ Public Class TArticuloSustituto
                 Return sql.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        ' A failed query also yields 1 rather than an error.
-        Return 1
+        Throw New Exception(sql.MSG_Error)
     End Function
 
 

@@ -480,7 +480,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
     ''' <summary>
     ''' Next identifier is MAX(Autorizador_Id) + 1 within the company in Col.Emp_Id, so numbering
     ''' restarts per company. For example, a highest Id of 7 gives 8. A company with no rows yields
-    ''' a NULL maximum and returns 1, and a query that fails to open also returns 1.
+    ''' a NULL maximum and returns 1, and a query that fails to open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim qNext As New TQuery(Me._Transaccion.Conexion)
@@ -494,7 +494,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
                 Return qNext.Data.Rows(0)("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(qNext.MSG_Error)
     End Function
 
 End Class

@@ -348,7 +348,8 @@ Public Class TCambioPrecios
         Qry.From(New TFrom("Cambio_Precios_Encabezado", "A", True))
         Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
         Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
-        If Qry.Open AndAlso Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
+        If Not Qry.Open Then Throw New Exception(Qry.MSG_Error)
+        If Not IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
             Return Qry.Data.Rows(0).Item("Maximo") + 1
         End If
         Return 1

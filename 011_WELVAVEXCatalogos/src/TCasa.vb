@@ -222,7 +222,8 @@ Public Class TCasa
             .From(New TFrom("Casa", "A", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         End With
-        If Resultado.Open AndAlso Not IsDBNull(Resultado.Data.Rows(0).Item("Maximo")) Then
+        If Not Resultado.Open Then Throw New Exception(Resultado.MSG_Error)
+        If Not IsDBNull(Resultado.Data.Rows(0).Item("Maximo")) Then
             Return Resultado.Data.Rows(0).Item("Maximo") + 1
         End If
         Return 1

@@ -487,8 +487,8 @@ Public Class TDum14
 
         ''' <summary>
         ''' Returns the highest Dum_Id of the product plus one. For example, a maximum of 25 gives
-        ''' 26. With no rows, MAX yields NULL and the result is 1. If the query fails, the result is
-        ''' also 1.
+        ''' 26. With no rows, MAX yields NULL and the result is 1. If the query fails, its error is
+        ''' raised.
         ''' </summary>
         Protected Overrides Function GetNext_Identity() As Long
 
@@ -507,7 +507,7 @@ Public Class TDum14
                         End If
 
                 End If
-                Return 1
+                Throw New Exception(Sql.MSG_Error)
 
 
         End Function

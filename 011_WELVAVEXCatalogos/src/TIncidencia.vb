@@ -197,7 +197,7 @@ Public Class TIncidencia
 
     ''' <summary>
     ''' Returns the highest inc_id for this company, branch and employee plus one. For example, a
-    ''' highest value of 7 gives 8. If there are no rows, or the query fails to open, it returns 1.
+    ''' highest value of 7 gives 8. If there are no rows it returns 1; a failed query raises.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Q As New TQuery(_Transaccion.Conexion)
@@ -213,7 +213,7 @@ Public Class TIncidencia
                 Return (Q.Data.Rows(0).Item("Maximo") + 1)
             End If
         End If
-        Return 1
+        Throw New Exception(Q.MSG_Error)
     End Function
 
 End Class

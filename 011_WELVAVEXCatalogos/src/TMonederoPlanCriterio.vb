@@ -564,7 +564,7 @@ Public Class TMonederoPlanCriterio
     End Function
     ''' <summary>
     ''' Ids are numbered per company as the highest Id plus one. Example: highest Id 12 gives 13; no
-    ''' rows gives 1, and so does a failed query.
+    ''' rows gives 1, and a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Consulta As TQuery
@@ -579,12 +579,12 @@ Public Class TMonederoPlanCriterio
                 Return Consulta.Data.Rows(0)("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(Consulta.MSG_Error)
     End Function
     ''' <summary>
     ''' Priority is counted per company, not per plan, so criteria from every plan of a company
-    ''' share one order. Example: highest priority 7 gives 8; no rows gives 1, and so does a failed
-    ''' query.
+    ''' share one order. Example: highest priority 7 gives 8; no rows gives 1, and a failed query
+    ''' raises its error.
     ''' </summary>
     Private Function GetNext_Prioridad() As Long
         Dim Consulta As TQuery
@@ -599,6 +599,6 @@ Public Class TMonederoPlanCriterio
                 Return Consulta.Data.Rows(0)("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(Consulta.MSG_Error)
     End Function
 End Class

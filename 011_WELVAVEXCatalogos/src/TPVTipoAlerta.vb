@@ -409,7 +409,7 @@ Public Class TPVTipoAlerta
 
     ''' <summary>
     ''' Next ID is the per-company maximum plus one. For example, if the maximum is 7, it
-    ''' returns 8. MAX over no rows is NULL, which gives 1. A failed query also gives 1.
+    ''' returns 8. MAX over no rows is NULL, which gives 1. A failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Q As New TQuery(_Transaccion.Conexion)
@@ -423,7 +423,7 @@ Public Class TPVTipoAlerta
                 Return Q.Data.Rows(0)("Maximo") + 1
             End If
         End If
-        Return 1
+        Throw New Exception(Q.MSG_Error)
     End Function
 
 End Class

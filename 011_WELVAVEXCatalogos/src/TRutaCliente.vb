@@ -715,7 +715,7 @@ Public Class TRutaCliente
     End Sub
     ''' <summary>
     ''' Next route number for the customer: MAX(Ruta_id) + 1 over that customer's rows, e.g. routes
-    ''' 2 and 5 give 6. No rows or a failed query give 1.
+    ''' 2 and 5 give 6. No rows give 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim sSql As New TQuery(_Transaccion.Conexion)
@@ -733,7 +733,7 @@ Public Class TRutaCliente
             End If
         End If
 
-        Return 1
+        Throw New Exception(sSql.MSG_Error)
 
     End Function
     ''' <summary>
