@@ -1701,9 +1701,11 @@ GO
 CREATE TABLE Kiosco_Video_FS (
     Kiosco_Id int NULL,
     Id int NULL,
-    Consecutivo int NULL,
+    Consecutivo int IDENTITY(1,1) NOT NULL,
     Video varbinary(max) NULL,
-    Video_Nombre varchar(255) NULL
+    Video_Nombre varchar(255) NULL,
+    Video_Fec_Actualizacion datetime NULL,
+    Video_Duracion int NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TKiosco.vb:348

@@ -135,4 +135,28 @@ Public Class TemporadaYVideoTests
         Assert.Equal(1, vVendedor.Data.Tables(0).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub VideoDeKiosco_Renombrado_SeGuardaSiNingunOtroDelKioscoTieneElNombre()
+        Dim vKiosco = Empresa_Nueva()
+        For Each vNombre In {"promo.mp4", "verano.mp4"}
+            Dim vNuevo As New TVideoKioscoFS(Conexion())
+            vNuevo.Col.Kiosco_Id = vKiosco
+            vNuevo.Col.Nombre = vNombre
+            vNuevo.Col.Video = New Byte() {1, 2, 3}
+            Assert.True(vNuevo.Insert(), vNuevo.MSG_Error)
+        Next
+        Dim vVideo As New TVideoKioscoFS(Conexion())
+        vVideo.Col.Consecutivo = CInt(Escalar("Select Consecutivo From Kiosco_Video_FS Where Kiosco_Id = @p0 And Video_Nombre = 'promo.mp4'", vKiosco))
+        Assert.True(vVideo.ListKey(), vVideo.MSG_Error)
+
+        vVideo.Col.Nombre = "verano.mp4"
+        Assert.False(vVideo.Actualizar())
+        vVideo.Col.Nombre = "otono.mp4"
+        Assert.True(vVideo.Actualizar(), vVideo.MSG_Error)
+        Dim vLeido As New TVideoKioscoFS(Conexion())
+        vLeido.Col.Consecutivo = vVideo.Col.Consecutivo
+        Assert.True(vLeido.ListKey(), vLeido.MSG_Error)
+        Assert.Equal("otono.mp4", vLeido.Col.Nombre)
+    End Sub
+
 End Class
