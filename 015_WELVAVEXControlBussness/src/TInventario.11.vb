@@ -260,6 +260,8 @@ Partial Public Class TInventario
                 If vTabla.Picking_Automatico(pUsuario_Id) = False Then
                     vMSG_Error = vTabla.MSG_Error
                 End If
+            Else
+                vMSG_Error = "Conexión inválida!"
             End If
         Catch ex As Exception
             vMSG_Error = ex.Message

@@ -277,6 +277,8 @@ Partial Public Class TInventario
                     resultado = Despacho.MSG_Error
                 End If
 
+            Else
+                resultado = "Conexión inválida!"
             End If
         Catch ex As Exception
             resultado = ex.Message
@@ -443,6 +445,8 @@ Partial Public Class TInventario
                 If Not oDespacho.NoFacturar() Then
                     resultado = oDespacho.MSG_Error
                 End If
+            Else
+                resultado = "Conexión inválida!"
             End If
         Catch ex As Exception
             resultado = ex.Message
@@ -610,6 +614,8 @@ Partial Public Class TInventario
                 If oDespacho.Enviar_Factura_Email(pDetalle, pParam, pPrefactura_Id) = False Then
                     resultado = oDespacho.MSG_Error
                 End If
+            Else
+                resultado = "Conexión inválida!"
             End If
         Catch ex As Exception
             resultado = ex.Message

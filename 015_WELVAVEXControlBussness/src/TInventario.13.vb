@@ -238,6 +238,8 @@ Partial Public Class TInventario
                     value = Obj.MSG_Error
                 End If
 
+            Else
+                value = "Conexión inválida!"
             End If
         Catch ex As Exception
             value = ex.Message
@@ -261,6 +263,8 @@ Partial Public Class TInventario
                     value = Obj.MSG_Error
                 End If
 
+            Else
+                value = "Conexión inválida!"
             End If
         Catch ex As Exception
             value = ex.Message
@@ -287,6 +291,8 @@ Partial Public Class TInventario
                     value = Obj.MSG_Error
                 End If
 
+            Else
+                value = "Conexión inválida!"
             End If
         Catch ex As Exception
             value = ex.Message

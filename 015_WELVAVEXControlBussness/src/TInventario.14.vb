@@ -811,6 +811,8 @@ Partial Public Class TInventario
                 If Not miTCol.Aplicar_Proforma(pUsuario_Id) Then
                     mRtn = miTCol.MSG_Error
                 End If
+            Else
+                mRtn = "Conexión inválida!"
             End If
         Catch ex As Exception
             ' Exception text is returned as the result, just like a MSG_Error from

@@ -790,6 +790,8 @@ Partial Public Class TInventario
                 If Not Obj.Anular() Then
                     vError = Obj.MSG_Error
                 End If
+            Else
+                vError = "Conexion invalid!"
             End If
 
         Catch ex As System.Exception
@@ -820,6 +822,8 @@ Partial Public Class TInventario
                 If Not Obj.Aplicar() Then
                     vError = Obj.MSG_Error
                 End If
+            Else
+                vError = "Conexion invalid!"
             End If
 
         Catch ex As System.Exception

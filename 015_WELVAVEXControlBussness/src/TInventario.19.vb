@@ -580,6 +580,8 @@ Partial Public Class TInventario
                 If Not oCaja.CerrarCaja_CierreZ Then
                     iMsg = oCaja.MSG_Error
                 End If
+            Else
+                iMsg = "Conexion invalid!"
             End If
         Catch ex As Exception
             iMsg = ex.Message
@@ -659,6 +661,8 @@ Partial Public Class TInventario
                 If Not oCaja.CerrarCaja_CierreZMensual(pAnio, pMes) Then
                     iMsg = oCaja.MSG_Error
                 End If
+            Else
+                iMsg = "Conexion invalid!"
             End If
         Catch ex As Exception
             iMsg = ex.Message

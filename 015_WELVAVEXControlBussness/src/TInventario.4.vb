@@ -603,6 +603,10 @@ Partial Public Class TInventario
 
                 End If
 
+            Else
+
+                lMSG_ERR = "Conexión inválida!"
+
             End If
 
         Catch ex As Exception
@@ -657,6 +661,10 @@ Partial Public Class TInventario
                 Inventario.Generar_Orden_Pedido_Web(pPreFactura_id, pCliente_Id, pRegInstruccionEnvio, pUsuario_id)
 
                 lMSG_ERR = Inventario.MSG_Error
+
+            Else
+
+                lMSG_ERR = "Conexión inválida!"
 
             End If
 

@@ -93,8 +93,7 @@ Partial Public Class TInventario
         Return Resultado
     End Function
     ''' <summary>
-    ''' An invalid connection leaves Resultado as the empty string, because there is no Else branch
-    ''' here.
+    ''' An empty string means the order was sent; otherwise the text is the error message.
     ''' </summary>
     Public Function Orden_Exterior_EnviarOrden(ByVal pConexion As String, ByVal pParam As ParamFilter, ByVal pDatos As DataSet) As String
         Dim Resultado As String = ""
@@ -106,6 +105,8 @@ Partial Public Class TInventario
                 If Not Col.EnviarOrden(pParam) Then
                     Resultado = Col.MSG_Error
                 End If
+            Else
+                Resultado = "Conexión inválida!"
             End If
         Catch ex As Exception
             Resultado = ex.Message

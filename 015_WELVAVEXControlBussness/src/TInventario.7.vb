@@ -689,6 +689,8 @@ Partial Public Class TInventario
 
                 If Not caja.CerrarOperacion() Then _
                     str = caja.MSG_Error
+            Else
+                str = "Conexión inválida!"
             End If
         Catch ex As System.Exception
             str = ex.Message
@@ -711,6 +713,8 @@ Partial Public Class TInventario
 
                 If Not caja.CerrarOperacion_Faltante(pFaltante, pFaltante_Permitido) Then _
                     str = caja.MSG_Error
+            Else
+                str = "Conexión inválida!"
             End If
         Catch ex As System.Exception
             str = ex.Message
@@ -732,6 +736,8 @@ Partial Public Class TInventario
                 ' CerrarOperacion_Faltante, which is what keeps the operation open.
                 If Not caja.Almacenar_Cierre_Faltante(pFaltante, pFaltante_Permitido) Then _
                     str = caja.MSG_Error
+            Else
+                str = "Conexión inválida!"
             End If
         Catch ex As System.Exception
             str = ex.Message

@@ -593,7 +593,6 @@ Partial Public Class TInventario
         Dim oResult As String = String.Empty
 
         Try
-            ' There is no Else branch, so an invalid connection returns String.Empty.
             If Me.ValidarConexion(pConexion) Then
                 Dim oBMD As New WELVAVEX.Inventario.TConteoProducto(Me._Transaccion.Conexion)
                 oBMD.Col.Emp_id = pEmp_Id
@@ -604,6 +603,8 @@ Partial Public Class TInventario
                 If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message
@@ -622,7 +623,6 @@ Partial Public Class TInventario
         Dim oResult As String = String.Empty
 
         Try
-            ' There is no Else branch, so an invalid connection returns String.Empty.
             If Me.ValidarConexion(pConexion) Then
                 Dim oBMD As New WELVAVEX.Inventario.TConteoProducto(Me._Transaccion.Conexion)
                 oBMD.Col.Emp_id = pEmp_Id
@@ -636,6 +636,8 @@ Partial Public Class TInventario
                 If oBMD.Conteo_WebUpdateTF(pArticulo_Id, pCantidad, pEfecto, pUsuarioId) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message
@@ -666,6 +668,8 @@ Partial Public Class TInventario
                 If oBMD.Conteo_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message
@@ -685,7 +689,6 @@ Partial Public Class TInventario
         Dim oResult As String = String.Empty
 
         Try
-            ' There is no Else branch, so an invalid connection returns String.Empty.
             If Me.ValidarConexion(pConexion) Then
                 Dim oBMD As New WELVAVEX.Inventario.TConteoEntrada(Me._Transaccion.Conexion)
                 oBMD.Col.Emp_id = pEmp_Id
@@ -698,6 +701,8 @@ Partial Public Class TInventario
                 If oBMD.ConteoEntrada_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message
@@ -728,6 +733,8 @@ Partial Public Class TInventario
                 If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message
@@ -763,7 +770,6 @@ Partial Public Class TInventario
         Dim oResult As String = String.Empty
 
         Try
-            ' There is no Else branch, so an invalid connection returns String.Empty.
             If Me.ValidarConexion(pConexion) Then
                 Dim oBMD As New WELVAVEX.Inventario.TConteoProducto(Me._Transaccion.Conexion)
                 oBMD.Col.Emp_id = pEmp_Id
@@ -775,6 +781,8 @@ Partial Public Class TInventario
                 If oBMD.Borrar_Detalle(pArticulo_Id) = True Then
                     oResult = oBMD.MSG_Error
                 End If
+            Else
+                oResult = "Conexión inválida!"
             End If
         Catch ex As Exception
             oResult = ex.Message

@@ -28,6 +28,8 @@ Partial Public Class TInventario
                 If vConteoProducto.Conteo_WebUpdateUbicacion(pArticulo_Id, pCantidad, pEfecto, pEquivalencia, pTipoPresentacion, pPosicion_X_Id, pPosicion_Y_Id, pPosicion_Z_Id) Then
                     vMsgError = vConteoProducto.MSG_Error
                 End If
+            Else
+                vMsgError = "Conexión inválida!"
             End If
         Catch ex As Exception
             vMsgError = ex.Message
@@ -518,6 +520,8 @@ Partial Public Class TInventario
                 If Not vConteoProducto.VerificarSubConteos() Then
                     vMSG = vConteoProducto.MSG_Error
                 End If
+            Else
+                vMSG = "Conexión inválida!"
             End If
         Catch ex As Exception
             vMSG = ex.Message()

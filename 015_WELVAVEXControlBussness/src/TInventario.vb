@@ -152,9 +152,9 @@ Partial Public Class TInventario
         Return _Datos
     End Function
     ''' <summary>
-    ''' Returns the text from ValidarDiferenciasBoletas_DetalleNotas. A failed connection check
-    ''' and any exception also give an empty string, so an empty result alone does not show
-    ''' which case happened.
+    ''' Returns the text from ValidarDiferenciasBoletas_DetalleNotas, or "Conexion invalid!" on a
+    ''' failed connection check. Any exception also gives an empty string, so an empty result
+    ''' alone does not show which case happened.
     ''' </summary>
     Public Function ValidarNotasProveedor_Antes_Aplicar(ByVal pConexion As String, ByVal pParam As ParamFilter) As String
         Dim Result As String = ""
@@ -170,6 +170,8 @@ Partial Public Class TInventario
                 ' returns an empty string.
                 Obj.Col.Nota_Id = CInt(pParam.Id)
                 Result = Obj.ValidarDiferenciasBoletas_DetalleNotas(_Datos)
+            Else
+                Result = "Conexion invalid!"
             End If
         Catch ex As Exception
             Result = ""
