@@ -44,7 +44,7 @@ Public Class TFacturaElectronica
 
     ''' <summary>
     ''' Returns a message instead of throwing: an exception becomes its text, and when
-    ''' ValidarConexion rejects pConexion no verification runs and the initial value is
+    ''' ValidarConexion rejects pConexion no verification runs and "Conexion invalid!" is
     ''' returned.
     ''' </summary>
     Public Function Exoneracion_Verifica_Datos(pConexion As String, pEmp_id As Integer, pNumeroDocumento As String, pFecha As DateTime) As String
@@ -54,6 +54,8 @@ Public Class TFacturaElectronica
                 Dim xManagerFE As New WELVAVEX.FacturacionElectronica.TFacturaElectronica(_Transaccion.Conexion)
 
                 xMsg = xManagerFE.Exoneracion_Verifica_Datos(pEmp_id, pNumeroDocumento, pFecha)
+            Else
+                xMsg = "Conexion invalid!"
             End If
         Catch ex As Exception
             xMsg = ex.Message

@@ -54,7 +54,7 @@ Public Class TFacturacion
 
     ''' <summary>
     ''' Errors share the return channel with results: on exception the returned text is ex.Message,
-    ''' and with an invalid connection it is an empty string. Callers cannot tell a result from an
+    ''' and with an invalid connection it is "Conexión inválida!". Callers cannot tell a result from an
     ''' error by type alone.
     ''' </summary>
     Public Function Buscar_Articulo_Regalia(ByVal pConexion As String, ByVal pEmpId As Integer, ByVal pSucId As Integer, ByVal pArticulo_Id As String) As String
@@ -64,6 +64,8 @@ Public Class TFacturacion
             If (ValidarConexion(pConexion)) Then
                 Dim mFactLin = New TFacturaLinea(_Transaccion.Conexion)
                 mRespuesta = mFactLin.Buscar_Articulo_Regalia(pEmpId, pSucId, pArticulo_Id)
+            Else
+                mRespuesta = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRespuesta = ex.Message
@@ -471,13 +473,15 @@ Public Class TFacturacion
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Liquidar_Orden_Express(ByVal pConexion As String, ByVal pDatos As System.Data.DataSet) As String
-        ' The returned text is whatever Express_Liquidar_Orden produces, or the exception message.
+        ' The returned text is whatever Express_Liquidar_Orden produces, "Conexión inválida!" or the exception message.
         Dim mRes As String = ""
         Try
             If Me.ValidarConexion(pConexion) Then
                 Dim mFactura As TFactura = New TFactura(_Transaccion.Conexion, False)
                 mFactura.Data = pDatos
                 mRes = mFactura.Express_Liquidar_Orden
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -1988,6 +1992,8 @@ Public Class TFacturacion
                     Anulacion_FormaPago_Tarjeta = mFact.MSG_Error
                 End If
                 mFact = Nothing
+            Else
+                Anulacion_FormaPago_Tarjeta = "Conexión inválida!"
             End If
         Catch ex As Exception
             Anulacion_FormaPago_Tarjeta = ex.Message
@@ -2476,6 +2482,8 @@ Public Class TFacturacion
                 If Not mCajCie.Insert() Then
                     mRes = mCajCie.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -2566,6 +2574,8 @@ Public Class TFacturacion
                 If Not mCajCie.Almacenar_Cierre_Faltante(pFaltante, pFaltante_Permitido) Then
                     mRes = mCajCie.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -2665,6 +2675,8 @@ Public Class TFacturacion
                 If Not mCajCie.Actualiza_Estado() Then
                     mRes = mCajCie.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -2855,6 +2867,8 @@ Public Class TFacturacion
                 If Not mTabla.CerrarCaja_CierreZ Then
                     mRes = mTabla.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -2913,6 +2927,8 @@ Public Class TFacturacion
                 If Not mTabla.CerrarCaja_CierreZMensual(pAnio, pMes) Then
                     mRes = mTabla.MSG_Error
                 End If
+            Else
+                mRes = "Conexión inválida!"
             End If
         Catch ex As Exception
             mRes = ex.Message
@@ -3714,6 +3730,8 @@ Public Class TFacturacion
 
                 End If
 
+            Else
+                Conciliacion_Autorizador_Servicio_Externo = "Conexión inválida!"
             End If
 
         Catch ex As Exception

@@ -424,6 +424,8 @@ Public Class TPlanLealtad
 				Msg = Socio.MSG_Error
 			End If
 
+		Else
+			Msg = "Conexion invalid!"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -448,6 +450,8 @@ Public Class TPlanLealtad
 			If Not Tarjeta.Activacion(pEmp_Id, pPlan_Id, pRangoInicial, pRangoFinal, pUsuario, pCategoria, pDescripcion) Then
 				Msg = Tarjeta.MSG_Error
 			End If
+		Else
+			Msg = "Conexion invalid!"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -473,6 +477,8 @@ Public Class TPlanLealtad
 			If Not Tarjeta.Activacion_Monto(pEmp_Id, pPlan_Id, pRangoInicial, pRangoFinal, pMonto, pUsuario, pCategoria, pDescripcion) Then
 				Msg = Tarjeta.MSG_Error
 			End If
+		Else
+			Msg = "Conexion invalid!"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -687,6 +693,8 @@ Public Class TPlanLealtad
 				Msg = Tarjeta.MSG_Error
 			End If
 
+		Else
+			Msg = "Conexion invalid!"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -709,6 +717,8 @@ Public Class TPlanLealtad
 				Msg = Tarjeta.MSG_Error
 			End If
 
+		Else
+			Msg = "Conexion invalid!"
 		End If
 
 		_Transaccion.Conexion.Close()

@@ -338,8 +338,7 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' Returns Autorizo's string unchanged. A failed connection check leaves the initial "" because
-    ''' there is no Else branch.
+    ''' Returns Autorizo's string unchanged. A failed connection check returns "Conexion invalid!".
     ''' </summary>
     Public Function PrecioArticuloImportacionCosto_Autorizo(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pImportacion As Integer, ByVal pArticulo_Id As String) As String
         Dim vTablaPrecio As TPrecioArticuloImportacioncosto
@@ -348,6 +347,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioArticuloImportacioncosto(_Transaccion.Conexion)
                 PrecioArticuloImportacionCosto_Autorizo = vTablaPrecio.Autorizo(pEmpresa, pImportacion, pArticulo_Id)
+            Else
+                PrecioArticuloImportacionCosto_Autorizo = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioArticuloImportacionCosto_Autorizo = vEx.Message
@@ -356,7 +357,7 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' Returns Rechazo's string unchanged. A failed connection check leaves the initial "".
+    ''' Returns Rechazo's string unchanged. A failed connection check returns "Conexion invalid!".
     ''' </summary>
     Public Function PrecioArticuloImportacionCosto_Rechazo(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pImportacion As Integer, ByVal pArticulo_Id As String) As String
         Dim vTablaPrecio As TPrecioArticuloImportacioncosto
@@ -365,6 +366,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioArticuloImportacioncosto(_Transaccion.Conexion)
                 PrecioArticuloImportacionCosto_Rechazo = vTablaPrecio.Rechazo(pEmpresa, pImportacion, pArticulo_Id)
+            Else
+                PrecioArticuloImportacionCosto_Rechazo = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioArticuloImportacionCosto_Rechazo = vEx.Message
@@ -649,7 +652,7 @@ Public Class TPrecio
     End Function
     ''' <summary>
     ''' Returns Siguiente's string unchanged for the given company, zone, branch and policy. A
-    ''' failed connection check leaves "".
+    ''' failed connection check returns "Conexion invalid!".
     ''' </summary>
     Public Function PrecioPolitica_Siguiente(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pZona As Integer, ByVal pSucursal As Integer, ByVal pPolitica As Integer) As String
         Dim vTablaPrecio As TPrecioPolitica
@@ -658,6 +661,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Siguiente = vTablaPrecio.Siguiente(pEmpresa, pZona, pSucursal, pPolitica)
+            Else
+                PrecioPolitica_Siguiente = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Siguiente = vEx.Message
@@ -666,7 +671,7 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' Returns Primero's string unchanged. A failed connection check leaves "".
+    ''' Returns Primero's string unchanged. A failed connection check returns "Conexion invalid!".
     ''' </summary>
     Public Function PrecioPolitica_Primero(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pPolitica As Integer) As String
         Dim vTablaPrecio As TPrecioPolitica
@@ -675,6 +680,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Primero = vTablaPrecio.Primero(pEmpresa, pPolitica)
+            Else
+                PrecioPolitica_Primero = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Primero = vEx.Message
@@ -693,6 +700,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Ultimo = vTablaPrecio.Ultimo(pEmpresa, pPolitica)
+            Else
+                PrecioPolitica_Ultimo = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Ultimo = vEx.Message
@@ -710,6 +719,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Posicion = vTablaPrecio.Posicion(pEmpresa, pPolitica, pPosicion)
+            Else
+                PrecioPolitica_Posicion = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Posicion = vEx.Message
@@ -728,6 +739,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Reordena = vTablaPrecio.Reordena_Politica(pEmpresa)
+            Else
+                PrecioPolitica_Reordena = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Reordena = vEx.Message
@@ -745,6 +758,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Anterior = vTablaPrecio.Anterior(pEmpresa, pZona, pSucursal, pPolitica)
+            Else
+                PrecioPolitica_Anterior = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Anterior = vEx.Message
@@ -762,6 +777,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Reordenar = vTablaPrecio.Reordena_Politica(pEmpresa)
+            Else
+                PrecioPolitica_Reordenar = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Reordenar = vEx.Message
@@ -793,7 +810,7 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' Returns Calculo's string unchanged. A failed connection check leaves "".
+    ''' Returns Calculo's string unchanged. A failed connection check returns "Conexion invalid!".
     ''' </summary>
     Public Function PrecioPolitica_Calculo(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pSucursal As Integer, ByVal pPolitica As Integer) As String
         Dim vTablaPrecio As TPrecioPolitica
@@ -802,6 +819,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Calculo = vTablaPrecio.Calculo(pEmpresa, pSucursal, pPolitica)
+            Else
+                PrecioPolitica_Calculo = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Calculo = vEx.Message
@@ -810,8 +829,8 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' pManual defaults to False and is passed to Revisa as given. A failed connection check leaves
-    ''' "".
+    ''' pManual defaults to False and is passed to Revisa as given. A failed connection check returns
+    ''' "Conexion invalid!".
     ''' </summary>
     Public Function PrecioPolitica_Revisa(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pSucursal As Integer, ByVal pPolitica As Integer, Optional ByVal pManual As Boolean = False) As String
         Dim vTablaPrecio As TPrecioPolitica
@@ -820,6 +839,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioPolitica(_Transaccion.Conexion)
                 PrecioPolitica_Revisa = vTablaPrecio.Revisa(pEmpresa, pSucursal, pPolitica, pManual)
+            Else
+                PrecioPolitica_Revisa = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PrecioPolitica_Revisa = vEx.Message
@@ -2100,7 +2121,7 @@ Public Class TPrecio
 #End Region
 #Region "Precio Articulo Por Sucursal"
     ''' <summary>
-    ''' In this region, Insert and Update report a failed connection as "Conexion invalid!". Delete,
+    ''' In this region, Insert, Update and Estado report a failed connection as "Conexion invalid!". Delete,
     ''' List, Listar and Consultar report it as "Conexión inválida". Callers that match on the text
     ''' must accept both.
     ''' </summary>
@@ -2266,8 +2287,8 @@ Public Class TPrecio
         End Try
     End Function
     ''' <summary>
-    ''' Returns Estado's string unchanged. When the connection check fails there is no Else branch,
-    ''' so the result stays at its initial empty string.
+    ''' Returns Estado's string unchanged. When the connection check fails it returns
+    ''' "Conexion invalid!".
     ''' </summary>
     Public Function PAxS_Estado(ByVal pConexion As String, ByVal pEmpresa As Integer, ByVal pSuc_Id As Integer, ByVal pArticulo_Id As String, ByVal pPrecio As Integer, ByVal pEstado As String) As String
         Dim vTablaPrecio As TPrecioArticuloXSucursal
@@ -2276,6 +2297,8 @@ Public Class TPrecio
             If ValidarConexion(pConexion) Then
                 vTablaPrecio = New TPrecioArticuloXSucursal(_Transaccion.Conexion)
                 PAxS_Estado = vTablaPrecio.Estado(pEmpresa, pSuc_Id, pArticulo_Id, pPrecio, pEstado)
+            Else
+                PAxS_Estado = "Conexion invalid!"
             End If
         Catch vEx As Exception
             PAxS_Estado = vEx.Message

@@ -380,6 +380,8 @@ Public Class TSAP
                         End If
                     Next
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message
@@ -411,6 +413,8 @@ Public Class TSAP
                         End If
                     Next
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message
@@ -512,6 +516,8 @@ Public Class TSAP
                     ' the loop skips it.
                     Catalogo.Catalogo_EliminaParametrosInactivo(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = "TSAP.Catalogo_ActualizaDS: " & ex.Message & ex.StackTrace
@@ -578,6 +584,8 @@ Public Class TSAP
                         End If
                     Next
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message.ToString
@@ -606,6 +614,8 @@ Public Class TSAP
                         End If
                     Next
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message.ToString
@@ -722,6 +732,8 @@ Public Class TSAP
                     ' Runs only when every row was updated, because a throw in the loop skips it.
                     Catalogo.CentroCosto_EliminaParametrosInactivo(pDatos.Tables(0).Rows(0)("Emp_id"), pDatos.Tables(0).Rows(0)("Cadena"))
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message.ToString
@@ -750,6 +762,8 @@ Public Class TSAP
                         End If
                     Next
                 End If
+            Else
+                Res = "Conexión inválida"
             End If
         Catch ex As Exception
             Res = ex.Message.ToString

@@ -43,6 +43,8 @@ Public Class TSincronizacion
                     'Las sincronizaciones de clientes se corrieron sin los datos actualizados, por tanto se actualizan los datos del cliente al sincronizar.
                     lOperacionCaja.Verificar_usuario()
                 End If
+            Else
+                lMsgError = "Conexión inválida!"
             End If
         Catch ex As Exception
             lMsgError = ex.Message
