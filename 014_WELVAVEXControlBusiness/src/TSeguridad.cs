@@ -1820,8 +1820,7 @@ namespace WELVAVEX.ControlBusiness
         }
         /// <summary>
         /// Changes the password after the current one has been checked by Cambiar_PasswordFAS. An
-        /// empty string means success. An invalid connection also returns an empty string, so ""
-        /// alone does not prove the change happened.
+        /// empty string means success. An invalid connection returns "Conexión inválida".
         /// </summary>
         public string Seg_Usuario_Cambiar_Password(string pConexion, string pLogin, string pPassword, string pNuevoPassword)
         {
@@ -1836,6 +1835,10 @@ namespace WELVAVEX.ControlBusiness
                 {
                     _Result = _Obj.MsgError;
                 }
+            }
+            else
+            {
+                _Result = "Conexión inválida";
             }
 
             _TransaccionSEG.Conexion.Close();

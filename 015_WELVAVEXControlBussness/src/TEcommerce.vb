@@ -1697,6 +1697,8 @@ Public Class TEcommerce
                 _Error = _TecoCarritoDetalle.MSG_Error
 
             End If
+        Else
+            _Error = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return _Error
@@ -1734,6 +1736,8 @@ Public Class TEcommerce
                 _Error = _TecoCarritoDetalle.MSG_Error
 
             End If
+        Else
+            _Error = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return _Error
@@ -1752,6 +1756,8 @@ Public Class TEcommerce
                 _Error = _TecoCarritoDetalle.MSG_Error
 
             End If
+        Else
+            _Error = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return _Error
@@ -3160,6 +3166,8 @@ Public Class TEcommerce
             If Not _EcoVenta.Actualizar_Orden_Compra_Encabezado_Venta(pOrden_Id) Then
                 msg = _EcoVenta.MSG_Error
             End If
+        Else
+            msg = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return msg
@@ -3176,6 +3184,8 @@ Public Class TEcommerce
             If Not _EcoVenta.EliminaVenta() Then
                 msg = _EcoVenta.MSG_Error
             End If
+        Else
+            msg = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return msg
@@ -3226,6 +3236,8 @@ Public Class TEcommerce
             If _EcoOrden.Clasificar_Articulo_Orden(pPuntuacion, pComentario, pEsNuevo, pDiferenciaPuntuacuion) Then
                 _error = _EcoOrden.MSG_Error
             End If
+        Else
+            _error = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return _error
@@ -3734,6 +3746,8 @@ Public Class TEcommerce
             If Not _EcoSec.ModifyEsquema(pLista) Then
                 [Error] = _EcoSec.MSG_Error
             End If
+        Else
+            [Error] = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
 

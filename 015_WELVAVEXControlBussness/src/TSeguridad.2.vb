@@ -781,6 +781,8 @@ Partial Public Class TSeguridad
                     pResp = x.MSG_Error
                 End If
             End If
+        Else
+            pResp = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return pResp

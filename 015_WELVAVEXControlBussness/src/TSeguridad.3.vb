@@ -9,7 +9,7 @@ Partial Public Class TSeguridad
     ''' Public methods here return an empty string on success and error text otherwise. Each closes
     ''' the shared connection before returning. This one saves the role's FAS locations and then
     ''' pushes them to the role's users. The push runs only if the save succeeded, and an invalid
-    ''' connection also returns an empty string.
+    ''' connection returns "Conexion invalid!".
     ''' </summary>
     Public Function Seg_Rol_Modificar_LocalizacionFAS(ByVal pConexion As String, ByVal pDatos As DataSet, ByVal pRol_Id As Integer) As String
         Dim result As String = ""
@@ -26,6 +26,8 @@ Partial Public Class TSeguridad
                     result = objRol.MSG_Error
                 End If
             End If
+        Else
+            result = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return result
@@ -38,6 +40,8 @@ Partial Public Class TSeguridad
             If Not objRol.ActualizarLocalizaciones_Rol_Usuario(pTipo_Registro, pTipo_Pantalla, pRol_Id, pUsuario_Id) Then
                 result = objRol.MSG_Error
             End If
+        Else
+            result = "Conexion invalid!"
         End If
         _Transaccion.Conexion.Close()
         Return result

@@ -19,6 +19,8 @@ Partial Public Class TSeguridad
                    If mSegUsuario.PV_Valida_Acceso_Transaccional_Administrativo(pMenu_id) Then
                        Resultado = mSegUsuario.Col.Mensaje
                    End If
+               Else
+                   Resultado = "Conexion invalid!"
                End If
            Catch Ex As Exception
                Resultado = Ex.Message
@@ -344,6 +346,8 @@ Partial Public Class TSeguridad
                If Not mUsuario.SalvarLocalizaciones(pDatos, pUsuario_Id) Then
                    Resultado = mUsuario.MSG_Error
                End If
+           Else
+               Resultado = "Conexion invalid!"
            End If
            Me._Transaccion.Conexion.Close()
            Return Resultado
@@ -363,6 +367,8 @@ Partial Public Class TSeguridad
                        Resultado = mRol.MSG_Error
                    End If
                End If
+           Else
+               Resultado = "Conexion invalid!"
                End If
 
            Me._Transaccion.Conexion.Close()

@@ -48,6 +48,8 @@ Partial Public Class TExpress
                 ' call reads them from the object rather than from a parameter.
                 obj.Data = pDatos
                 If Not obj.EnviarCotizacion(pParam, Nothing) Then Rtn = obj.MSG_Error
+            Else
+                Rtn = "Conexion invalid!"
             End If
         Catch ex As Exception
             Rtn = ex.Message
