@@ -375,8 +375,8 @@ Partial Public Class TExpress
     End Function
 
     ''' <summary>
-    ''' This returns a message when an applied movement exists for the order, and an empty string
-    ''' when none exists or the connection does not validate. No transaction is opened.
+    ''' This returns a message when an applied movement exists for the order or the connection does
+    ''' not validate, and an empty string when none exists. No transaction is opened.
     ''' </summary>
     Public Function Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados(pConexion As String, pEmpresa As Integer, pCallCenter As Integer, pOrden_Id As Long) As String
         Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados = String.Empty
@@ -387,6 +387,8 @@ Partial Public Class TExpress
                 If Not IsNothing(RgsOrden) Then
                     Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados = "Hay movimientos aplicados para la orden"
                 End If
+            Else
+                Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados = "Conexion invalid!"
             End If
 
         Catch ex As Exception
@@ -428,6 +430,8 @@ Partial Public Class TExpress
                 If Not Cls.ModicarCoordenadas() Then
                     Return Cls.MSG_Error
                 End If
+            Else
+                Exp_Orden_Encabezado_Par_Modifica_Coordenadas = "Conexion invalid!"
             End If
         Catch ex As Exception
             Exp_Orden_Encabezado_Par_Modifica_Coordenadas = ex.Message.ToString
@@ -448,6 +452,8 @@ Partial Public Class TExpress
                 If Not IsNothing(RgsOrden) Then
                     Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados_Sucursal = "Hay movimientos aplicados para la orden"
                 End If
+            Else
+                Exp_Orden_Encabezado_Par_Verifica_Movimientos_Aplicados_Sucursal = "Conexion invalid!"
             End If
 
         Catch ex As Exception
