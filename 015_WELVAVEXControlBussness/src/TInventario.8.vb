@@ -600,7 +600,7 @@ Partial Public Class TInventario
                 oBMD.Col.Conteo_id = pConteo_Id
                 oBMD.Col.Tipo = pTipo
 
-                If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = True Then
+                If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else
@@ -633,7 +633,7 @@ Partial Public Class TInventario
 
                 oBMD.Data = pDatos
 
-                If oBMD.Conteo_WebUpdateTF(pArticulo_Id, pCantidad, pEfecto, pUsuarioId) = True Then
+                If oBMD.Conteo_WebUpdateTF(pArticulo_Id, pCantidad, pEfecto, pUsuarioId) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else
@@ -665,7 +665,7 @@ Partial Public Class TInventario
                 oBMD.Col.Bodega_id = pBodega
                 oBMD.Data = pDatos
 
-                If oBMD.Conteo_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = True Then
+                If oBMD.Conteo_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else
@@ -698,7 +698,7 @@ Partial Public Class TInventario
                 oBMD.Col.Conteo_id = pConteo_Id
                 oBMD.Data = pDatos
 
-                If oBMD.ConteoEntrada_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = True Then
+                If oBMD.ConteoEntrada_Actualiza_Detalle_Lote(pArticulo_Id, pUsuarioId) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else
@@ -730,7 +730,7 @@ Partial Public Class TInventario
                 oBMD.Col.Tipo = pTipo
                 oBMD.Col.Bodega_id = pBodega
 
-                If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = True Then
+                If oBMD.Conteo_WebUpdate(pArticulo_Id, pCantidad, pEfecto) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else
@@ -778,7 +778,7 @@ Partial Public Class TInventario
                 oBMD.Col.Tipo = pTipo
                 oBMD.Col.Bodega_id = pBodega
 
-                If oBMD.Borrar_Detalle(pArticulo_Id) = True Then
+                If oBMD.Borrar_Detalle(pArticulo_Id) = False Then
                     oResult = oBMD.MSG_Error
                 End If
             Else

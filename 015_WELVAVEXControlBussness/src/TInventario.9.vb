@@ -25,7 +25,7 @@ Partial Public Class TInventario
                 vConteoProducto.Col.Bodega_Id = pBodega_Id
                 vConteoProducto.Col.Conteo_Id = pConteo_Id
                 vConteoProducto.Col.Tipo = pTipo
-                If vConteoProducto.Conteo_WebUpdateUbicacion(pArticulo_Id, pCantidad, pEfecto, pEquivalencia, pTipoPresentacion, pPosicion_X_Id, pPosicion_Y_Id, pPosicion_Z_Id) Then
+                If Not vConteoProducto.Conteo_WebUpdateUbicacion(pArticulo_Id, pCantidad, pEfecto, pEquivalencia, pTipoPresentacion, pPosicion_X_Id, pPosicion_Y_Id, pPosicion_Z_Id) Then
                     vMsgError = vConteoProducto.MSG_Error
                 End If
             Else
