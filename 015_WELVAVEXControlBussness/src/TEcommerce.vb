@@ -3233,7 +3233,7 @@ Public Class TEcommerce
             _EcoOrden.Col.Articulo_Id = pArticulo_Id
             _EcoOrden.Col.Venta_Id = pOrden_Id
 
-            If _EcoOrden.Clasificar_Articulo_Orden(pPuntuacion, pComentario, pEsNuevo, pDiferenciaPuntuacuion) Then
+            If Not _EcoOrden.Clasificar_Articulo_Orden(pPuntuacion, pComentario, pEsNuevo, pDiferenciaPuntuacuion) Then
                 _error = _EcoOrden.MSG_Error
             End If
         Else
