@@ -219,10 +219,11 @@ Partial Public Class TInterfazCedi
                                 'Debo modificar el estado del documento
                                 DrMov.Item("Mov_Estado") = "AP"
                                 DrMov.AcceptChanges()
-                                ' A failed apply only records the message on the control row. The
-                                ' control is still removed and success is still logged.
+                                ' A failed apply records the message on the control row and stops
+                                ' processing, so the control is kept and no success is logged.
                                 If Movimiento.Aplicar = False Then
                                     pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(Movimiento.MSG_Error, pDrControl)
+                                    Throw New Exception(Movimiento.MSG_Error)
                                 End If
                                 'Modico el estado del control a proceso
 
