@@ -44,12 +44,6 @@ Partial Public Class TInterfazCedi
             lFiltro.Nombre = "BLO"
             lFiltro.Filtro = "Documento_Referencia"
             lFiltro.Referencia = pDrControl("Referencia2")
-            ' A log entry already matching this delivery reference means it was processed before.
-            ' The control row is removed and False is returned without recording an error.
-            If bitacora.List(lFiltro) = True Then
-                pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, pInterfaz.Data.Tables("LORLEREN_SELTAVEX_ENV_ENTREGA").Rows(0)("Tipo_Pedido"))
-                Return False
-            End If
 
             ' A one-row control table gives List_Entrega_SELTAVEX the delivery and request numbers
             ' to load.
@@ -69,6 +63,13 @@ Partial Public Class TInterfazCedi
             If Not pInterfaz.Data.Tables.Contains("LORLEREN_SELTAVEX_ENV_ENTREGA") Then
                 pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
                 Throw New Exception(_MsgError)
+            End If
+
+            ' A log entry already matching this delivery reference means it was processed before.
+            ' The control row is removed and False is returned without recording an error.
+            If pInterfaz.Data.Tables("LORLEREN_SELTAVEX_ENV_ENTREGA").Rows.Count > 0 AndAlso bitacora.List(lFiltro) = True Then
+                pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, pInterfaz.Data.Tables("LORLEREN_SELTAVEX_ENV_ENTREGA").Rows(0)("Tipo_Pedido"))
+                Return False
             End If
 
             ' Every row of the delivery counts, bonus lines included, so the total must equal the
