@@ -79,7 +79,7 @@ Partial Public Class TInterfazCedi
                     pConteo.Col.Detalle.Tables.Add(pDtDel)
                     If Not pConteo.Insert Then
                         pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pConteo.MSG_Error, pDrControl)
-                        Throw New Exception(_MsgError)
+                        Throw New Exception(pConteo.MSG_Error)
                     End If
                     ' The inserted header is handed back to the caller through ColsConteo.
                     pInterfazMasiva.ColsConteo = pConteo.Col
@@ -159,10 +159,10 @@ Partial Public Class TInterfazCedi
                             End If
                         Else
                             If Not pCola.Insert_Hist Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                             If Not pCola.Remove Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                         End If
                     Case "PED"
@@ -307,14 +307,14 @@ Partial Public Class TInterfazCedi
                     End If
                     ' Moving the document out of "PE" keeps a later run from sending it again.
                     If Not pOrden.Modificar_Estado_Interfaz("EN") Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pOrden.MSG_Error)
                     End If
                     If Not pCola.Insert_Hist Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
 
                     If Not pCola.Remove() Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
                     .Commit()
                 End With
@@ -404,13 +404,13 @@ Partial Public Class TInterfazCedi
                         Throw New Exception(pInterfaz.MSG_Error)
                     End If
                     If Not pPedido.Modificar_Estado_Interfaz("EN") Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pPedido.MSG_Error)
                     End If
                     If Not pCola.Insert_Hist Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
                     If Not pCola.Remove() Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
                     .Commit()
                 End With
