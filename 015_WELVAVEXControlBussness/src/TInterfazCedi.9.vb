@@ -50,6 +50,7 @@ Partial Public Class TInterfazCedi
             Dim _TablaControl As DataTable = _Interfaz.GenerarTablaControl()
             _TablaControl = _Interfaz.Data.Tables("CEFA_SELTAVEX_CONTROL").Copy
             For Each _FilaControl As DataRow In _TablaControl.Rows
+                TipoTransaccion = 0
 
                 ' Branch order matters. Types 1 and 5 both need Referencia1 = "0" and differ
                 ' only by Referencia4 = "I". The "A" and "TF" values are excluded here so
@@ -152,6 +153,7 @@ Partial Public Class TInterfazCedi
             Next
 
         Catch ex As Exception
+            MsgError = ex.Message
         Finally
             ' The connection is closed once, after every control row has been handled, and
             ' also when the loop ends with an exception.
@@ -181,6 +183,7 @@ Partial Public Class TInterfazCedi
             ' received, so the control row is only removed.
             _Filtro.Referencia = pDrControl.Item("Referencia2")
             If Orden_Local_Control.List(_Filtro) Then
+                _MsgError = "La entrega ya fue recibida anteriormente, se removió el registro de control."
                 pInterfaz.Remove_Control_Entrega_SQL(pDrControl)
                 Return False
             End If
@@ -195,17 +198,20 @@ Partial Public Class TInterfazCedi
             End If
             If IsNothing(pInterfazMasiva.ColsOrden) Then
                 'No se creo la orden por ende no tenemos que recibir la mercaderia en el CEDI
+                _MsgError = pInterfazMasiva.MSG_Error
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
                 Return False
             End If
 
             If Not pInterfazMasiva.Obtener_Orden_Local_Detalle(pInterfazMasiva.ColsOrden.Emp_Id, pInterfazMasiva.ColsOrden.Suc_Id, pInterfazMasiva.ColsOrden.Orden_Id) Then
                 'No se obtuvo el detalle, en vez de remover el control se marca el registro con error y se omite
-                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
+                _MsgError = pInterfazMasiva.MSG_Error
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
                 Return False
             End If
             If pInterfazMasiva.Data.Tables("Detalle").Rows.Count <= 0 Then
                 'El detalle de la orden salió vacio y no continua el proceso
+                _MsgError = "El detalle de la orden no tiene líneas, no se puede procesar."
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
                 Return False
             End If
@@ -219,6 +225,7 @@ Partial Public Class TInterfazCedi
             _FilaEntrega.Item("Numero_Solicitud") = pDrControl.Item("Referencia3")
             If Not pInterfaz.List_Entrega_SQL(_FilaEntrega, False) Then
                 'No existe esta entrega en la tabla de interfaz, por tanto se marca el control con error
+                _MsgError = pInterfaz.MSG_Error
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfaz.MSG_Error, pDrControl)
                 Return False
             End If
@@ -228,12 +235,14 @@ Partial Public Class TInterfazCedi
             'Validando la orden y pedido con la data de control
             If Not _TablaEntrega.Rows(0).Item("Cantidad_Lineas") = pDrControl.Item("Cantidad_Lineas") Then
                 'No cuadra la cantidad de lineas en el detalle, por tanto pasa a error
-                pInterfaz.Modify_Mensaja_Error_Control_SQL("La cantidad de líneas del detalle no concuerda con la interfaz, no se puede procesar.", pDrControl)
+                _MsgError = "La cantidad de líneas del detalle no concuerda con la interfaz, no se puede procesar."
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
                 Return False
             End If
             If Not _TablaEntrega.Rows(0).Item("Cantidad_Items") = pDrControl.Item("Cantidad_Items") Then
                 'No cuadra la cantidad de items en el detalle, por tanto pasa a error
-                pInterfaz.Modify_Mensaja_Error_Control_SQL("La cantidad de items del detalle no concuerda con la interfaz, no se puede procesar.", pDrControl)
+                _MsgError = "La cantidad de items del detalle no concuerda con la interfaz, no se puede procesar."
+                pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
                 Return False
             End If
             ' The ordered quantity in the first detail row must be at least the delivered
