@@ -91,9 +91,13 @@ Public Class TInterfazChatBot
         Catch ex As Exception
             ' A failure while creating the table has already dropped it inside the creation
             ' function. This drop covers failures in the later steps.
-            Borrar_Tabla_Temporal(vSolicitudArticulo.NombreTablaTemp)
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
             vRes = GenereDSError(ex.Message)
+            Try
+                Borrar_Tabla_Temporal(vSolicitudArticulo.NombreTablaTemp)
+            Catch exBorrar As Exception
+                Metodos.Save_Msg(Me, exBorrar.Message, exBorrar.Source)
+            End Try
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -105,7 +109,7 @@ Public Class TInterfazChatBot
 
 #Region "Seguridad"
     ''' <summary>
-    ''' Any exception returns Nothing, and it is neither logged nor rethrown. Callers cannot tell an
+    ''' Any exception returns Nothing, and it is logged but not rethrown. Callers cannot tell an
     ''' error from an empty result.
     ''' </summary>
     Public Function Login(pLogin As String, pPassword As String, pTipoValidacion As Integer) As TRegSegUsuario
@@ -114,6 +118,7 @@ Public Class TInterfazChatBot
         Try
             vRes = New ChatBot.TSolicitudSeguridad(_Transaccion.Conexion).Login(pLogin, pPassword, pTipoValidacion)
         Catch ex As Exception
+            Metodos.Save_Msg(Me, ex.Message, ex.Source)
             vRes = Nothing
         Finally
             _Transaccion.Conexion.Close()
@@ -128,6 +133,7 @@ Public Class TInterfazChatBot
         Try
             vRes = New ChatBot.TSolicitudSeguridad(_Transaccion.Conexion).ListKey_Sucursal(pEmp_Id, pSuc_Id)
         Catch ex As Exception
+            Metodos.Save_Msg(Me, ex.Message, ex.Source)
             vRes = Nothing
         Finally
             _Transaccion.Conexion.Close()
@@ -142,6 +148,7 @@ Public Class TInterfazChatBot
         Try
             vRes = New ChatBot.TSolicitudSeguridad(_Transaccion.Conexion).ListKey_Cliente(pEmp_Id, pCliente_Id)
         Catch ex As Exception
+            Metodos.Save_Msg(Me, ex.Message, ex.Source)
             vRes = Nothing
         Finally
             _Transaccion.Conexion.Close()
