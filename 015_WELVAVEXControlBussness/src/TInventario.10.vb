@@ -132,11 +132,12 @@ Partial Public Class TInventario
                     .Col.Emp_id = pEmpId
                     .Col.Suc_id = pSucId
 
-                    ' When ListaXFechas returns False, ds stays Nothing instead of an error
-                    ' DataSet. Only an invalid connection or an exception produces
-                    ' GenereDSError here.
+                    ' When ListaXFechas returns False, ds is an error DataSet built from
+                    ' MSG_Error, as for an invalid connection or an exception.
                     If .ListaXFechas(pEstado, pFechaDesde, pFechaHasta) Then
                         ds = .Data
+                    Else
+                        ds = GenereDSError(.MSG_Error)
                     End If
                 End With
             Else
@@ -646,14 +647,16 @@ Partial Public Class TInventario
                         clase.Col.Emp_Id = pEmp_Id
                         ' The distribution center is not a parameter; it comes from the order
                         ' loaded by ListKey, so the order must be found first. When ListKey
-                        ' returns False, NoDespacharPedido is never called and the empty
-                        ' string is returned, the same as on success.
+                        ' returns False, NoDespacharPedido is never called and the order
+                        ' entity's MSG_Error is returned.
                         clase.Col.CEDI_Id = .Col.CEDI_Id
                         clase.Col.Suc_Id = pSuc_Id
                         clase.Col.Pedido_Id = pPedido_Id
                         If Not clase.NoDespacharPedido(pUsuario_id) Then
                             ErrorCatch = clase.MSG_Error
                         End If
+                    Else
+                        ErrorCatch = .MSG_Error
                     End If
                 End With
             Else
