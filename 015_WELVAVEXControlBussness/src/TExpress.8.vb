@@ -175,9 +175,14 @@ Partial Public Class TExpress
                                     ' Only details whose requested quantity equals the
                                     ' received quantity are summed. Example: (5 requested, 5
                                     ' received) and (2, 0) give 5, so "3"; a single (0, 0)
-                                    ' gives 0, so "4".
+                                    ' gives 0, so "4". A lone record with an error other than
+                                    ' "No hay datos" is thrown, as for trans_pick.
+                                    Dim detalle As List(Of TRegMov_Inventario_Detalle) = tif_inv.Lista_Movimiento_Orden_SubOrden_Detalle(pConexion, pEmpresa, pCallcenter, pOrden)
+                                    If detalle.Count = 1 AndAlso detalle(0).MsgError.Trim.Length > 0 AndAlso detalle(0).MsgError.Trim <> "No hay datos" Then
+                                        Throw New Exception(detalle(0).MsgError)
+                                    End If
                                     Dim listaTemporal As IEnumerable(Of TRegMov_Inventario_Detalle) =
-                                        From p In tif_inv.Lista_Movimiento_Orden_SubOrden_Detalle(pConexion, pEmpresa, pCallcenter, pOrden)
+                                        From p In detalle
                                         Where p.Cantidad = p.Cantidad_Recibida
 
                                     Dim tmp_datos_orden As Integer = Convert.ToInt32(listaTemporal.Sum(Function(a) a.Cantidad_Recibida))

@@ -413,7 +413,8 @@ Partial Public Class TInventario
             If ValidarConexion(pConexion) Then
                 Dim _TMov_Inventario_Detalle As New TMov_Inventario_Detalle(_Transaccion.Conexion)
                 Lista_Movimiento_Orden_SubOrden_Detalle = _TMov_Inventario_Detalle.Lista_Movimiento_Orden_SubOrden_Detalle(pEmpresa, pCallCenter, pOrden_Id)
-                If Not IsNothing(Lista_Movimiento_Orden_SubOrden_Detalle) Then
+                If IsNothing(Lista_Movimiento_Orden_SubOrden_Detalle) Then
+                    Lista_Movimiento_Orden_SubOrden_Detalle = New List(Of TRegMov_Inventario_Detalle)
                     Dim _TRegMov_Inventario_Detalle As New TRegMov_Inventario_Detalle
                     _TRegMov_Inventario_Detalle.MsgError = _TMov_Inventario_Detalle.MSG_Error
                     Lista_Movimiento_Orden_SubOrden_Detalle.Add(_TRegMov_Inventario_Detalle)
