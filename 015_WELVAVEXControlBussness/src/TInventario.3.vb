@@ -90,7 +90,7 @@ Partial Public Class TInventario
                     lmsgError = lAjuste.MSG_Error
                 End If
             Else
-                lmsgError = False
+                lmsgError = "Conexión inválida!"
             End If
         Catch ex As Exception
             lmsgError = ex.Message
