@@ -774,8 +774,8 @@ Partial Public Class TInventario
 
     Public Function Boleta_Local_Detalle_Lote_ListKey(ByVal pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pBodega_Id As Integer,
                                                 pBoleta_id As Integer, pArticulo_Id As String, pNumeroLote As String) As Boolean
-        ' False covers three cases alike: a rejected connection, an exception, and a False
-        ' from ListDetalle_Lote. Callers cannot tell a missing lot from a failure.
+        ' False covers a rejected connection and a lot that is not there. A failed lookup
+        ' or an exception propagates to the caller.
         Dim Key As Boolean = False
         Dim tMT As Inventario.TBoletaLocal
 
@@ -795,10 +795,11 @@ Partial Public Class TInventario
                 End With
 
                 Key = tMT.ListDetalle_Lote()
+                If Not Key AndAlso tMT.MSG_Error <> "" Then Throw New Exception(tMT.MSG_Error)
             End If
 
         Catch ex As Exception
-            Key = False
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
