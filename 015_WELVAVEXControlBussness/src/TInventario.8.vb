@@ -715,10 +715,10 @@ Partial Public Class TInventario
 
     ''' <summary>
     ''' This shares its first eight parameters with the overload above. Unlike that one, it writes
-    ''' pBodega, 0 when omitted, into Col.Bodega_id.
+    ''' pBodega into Col.Bodega_id.
     ''' </summary>
     Public Function Conteo_WebUpdate(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pConteo_Id As Integer, ByVal pTipo As Integer, ByVal pArticulo_Id As String,
-                                ByVal pCantidad As Double, ByVal pEfecto As String, Optional pBodega As Integer = 0) As String
+                                ByVal pCantidad As Double, ByVal pEfecto As String, ByVal pBodega As Integer) As String
         Dim oResult As String = String.Empty
 
         Try
