@@ -489,9 +489,8 @@ Public Class TLealtad
     End Function
 
     ''' <summary>
-    ''' Never throws. If the call throws, an empty model carrying Msg_Error is returned. Callers
-    ''' test only for Nothing, so that model's default Plan_Id and Tipo_Tarjeta are then
-    ''' applied.
+    ''' If the call throws, the exception is passed on, and the calling Catch reports it in
+    ''' Mensaje_Error.
     ''' </summary>
     Private Function Consulta_Tarjeta(pTipo_Tarjeta As Integer, pTarjeta As String, pEmp_Id As Integer) As WELVAVEX.PlanLealtad.TarjetaModel
         Dim vTarjeta As New WELVAVEX.PlanLealtad.TarjetaModel
@@ -500,7 +499,7 @@ Public Class TLealtad
             Dim vUrl As String = Me._UrlApiPlanLealtad & "/Api/Tarjeta/Consulta_Tarjeta"
             vTarjeta = _Lealtad.Consulta_Tarjeta(vUrl, _Llave, pEmp_Id, pTipo_Tarjeta, pTarjeta, False, 0)
         Catch ex As Exception
-            vTarjeta.Msg_Error = ex.Message
+            Throw
         End Try
 
         Return vTarjeta
