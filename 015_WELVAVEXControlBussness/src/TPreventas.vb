@@ -472,13 +472,10 @@ Public Class TPreventas
             If ValidarConexion(pConexion) = True Then
                 Dim mTransaccion As TPreventa = New TPreventa(_Transaccion.Conexion, False)
 
+                ' -1 is the failure value of the counter call and is returned as is.
                 Result = mTransaccion.ContadorSucursal_Siguiente(pEmp_Id, pSuc_Id, LLave)
-                ' -1 is treated as the failure value of the counter call.
-                If Result = -1 Then
-                    Result = mTransaccion.MSG_Error
-                End If
             Else
-                Result = "Conexión inválida!"
+                Result = -1
             End If
         Catch ex As Exception
             Result = 0
