@@ -56,7 +56,7 @@ Public Class TReceptorFE
                 If m_Receptor.Insert Then
                     LResult = "ID:" & m_Receptor.Col.Id
                 Else
-                    LResult = m_Receptor.MSG_Error
+                    Return m_Receptor.MSG_Error
                 End If
 
                 If pParametros.Filtro = "Cliente" Then
@@ -131,7 +131,7 @@ Public Class TReceptorFE
                 Dim m_Receptor As TReceptor_FE = New TReceptor_FE(Me._Transaccion_FE.Conexion, Me._Transaccion.Conexion) With {.Col = pDatos}
 
                 If Not m_Receptor.Update Then
-                    LResult = m_Receptor.MSG_Error
+                    Return m_Receptor.MSG_Error
                 End If
 
                 If pParametros.Filtro = "Cliente" Then
@@ -317,7 +317,7 @@ Public Class TReceptorFE
             m_Receptor.Col.NumIdentificacion = pIdentificacion
             LResult = m_Receptor.Exists()
         Catch ex As Exception
-            LResult = False
+            Throw
         Finally
             Me._Transaccion.Conexion.Close()
             Me._Transaccion_FE.Conexion.Close()

@@ -328,8 +328,7 @@ Public Class TReceptor_FE
 
     ''' <summary>
     ''' Returns True only if the query succeeds and at least one row has Col.NumIdentificacion. A
-    ''' query failure or exception also returns False, without logging and without setting
-    ''' MSG_Error, so False does not prove the receptor is absent.
+    ''' query failure or exception is thrown, so False means the receptor is absent.
     ''' </summary>
     Public Function Exists() As Boolean
         Try
@@ -363,10 +362,10 @@ Public Class TReceptor_FE
                     Return False
                 End If
             Else
-                Return False
+                Throw New Exception(_Select.MSG_Error)
             End If
         Catch Ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
