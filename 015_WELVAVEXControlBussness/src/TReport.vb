@@ -381,7 +381,7 @@ Public Class TReport
                 ' This closes the connection held by the report's own transaction. The Finally
                 ' block below closes this class's connection. Both are closed on the success path
                 ' and on the Generar failure path.
-                mRep.Transaccion.Conexion.Close()
+                If Not mRep Is Nothing Then mRep.Transaccion.Conexion.Close()
             End If
         Catch ex As Exception
             ' Any exception, from a report constructor, Generar or the close above, ends here. It
