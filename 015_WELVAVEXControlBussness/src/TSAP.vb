@@ -578,7 +578,7 @@ Public Class TSAP
                     End If
                     For Each Dr As DataRow In pDatos.Tables(0).Rows
                         If Not Catalogo.Moneda_Actualiza(Dr("Emp_id"), Dr("ID"), Dr("Nombre"), Dr("Local"), Dr("Activo")) Then
-                            Res = Catalogo.MSG_Error
+                            Throw New Exception(Catalogo.MSG_Error)
                         Else
                             Res = ""
                         End If
