@@ -470,7 +470,8 @@ Partial Public Class TSeguridad
 
                 ' Passing 0 records no disabling user for the account.
                 If Not objUsuario.Actualizar_Deshabilitar_Usuario(0) Then
-                    result = objUsuario.MSG_Error
+                    _Transaccion.RollBack()
+                    Return objUsuario.MSG_Error
                 End If
 
                 _Transaccion.Commit()
