@@ -852,9 +852,12 @@ Partial Public Class TSeguridad : Inherits WELVAVEX.ControlBussness.TControlBusi
         If Me.ValidarConexion(pConexion) Then
 
             Dim Ctrl = New WELVAVEX.Seguridad.TSegMenuOpcionesXUsuarioPermiso(_Transaccion.Conexion)
+            Ctrl.Col.Modulo_Id = pModulo_Id
+            Ctrl.Col.Menu_Id = pMenu_Id
+            Ctrl.Col.Opcion_Id = pOpcion_Id
             Ctrl.Col.Usuario_Id = pUsuario_Id
 
-            ' The lookup runs with only Usuario_Id set. After a hit, the requested Modulo_Id,
+            ' The lookup runs with the full four-part key set. After a hit, the requested Modulo_Id,
             ' Menu_Id and Opcion_Id are written onto Col, so the returned record always carries
             ' the key the caller asked for, whatever ListKey loaded into those fields.
             If Ctrl.ListKey() Then
