@@ -34,7 +34,7 @@ Partial Public Class TSeguridad
     End Function
 
     ''' <summary>
-    ''' Only Usuario_Id is set before ListKey. After a successful lookup the module, menu and option
+    ''' All four key ids are set before ListKey. After a successful lookup the module, menu and option
     ''' ids on Col are overwritten with the caller's values, so the returned record always echoes
     ''' the requested key. Returns Nothing when the connection is invalid or nothing is found.
     ''' </summary>
@@ -43,6 +43,9 @@ Partial Public Class TSeguridad
         If ValidarConexion(pConexion) Then
             Dim mMenuOpcionesXUsuarioTemporal As New Seguridad.TSegMenuOpcionesXUsuaroTemporal(_Transaccion.Conexion)
 
+            mMenuOpcionesXUsuarioTemporal.Col.Modulo_Id = pModulo_Id
+            mMenuOpcionesXUsuarioTemporal.Col.Menu_Id = pMenu_Id
+            mMenuOpcionesXUsuarioTemporal.Col.Opcion_Id = pOpcion_Id
             mMenuOpcionesXUsuarioTemporal.Col.Usuario_Id = pUsuario_Id
             If mMenuOpcionesXUsuarioTemporal.ListKey Then
                 mMenuOpcionesXUsuarioTemporal.Col.Modulo_Id = pModulo_Id
