@@ -105,9 +105,9 @@ Partial Public Class TSeguridad
             End If
 
         Catch ex As Exception
-            ' A failure here returns Nothing, the same as an invalid connection, so callers cannot
-            ' tell the two apart.
-            Lista = Nothing
+            ' A failure here is passed on to the caller, so it is not confused with an invalid
+            ' connection or an empty result.
+            Throw
         Finally
             _Transaccion.Conexion.Close()
         End Try
