@@ -11,9 +11,11 @@ Public Class TSucursalFE
 
     Public Function Sucursal_Insert(pConexion As String, pDatos As TRegSucursalFE) As String
         Dim Result = ""
+        Dim trans As AccesoDatos.TTransaction = Nothing
 
         Try
-            Dim trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
+            If Not ValidarConexion(pConexion) Then Return "Conexion invalid!"
+            trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
             Dim SucursalFE = New FacturacionElectronica.TSucursal_FE(trans.Conexion, Me._Transaccion.Conexion)
             SucursalFE.Col() = pDatos
             If Not SucursalFE.Insert() Then
@@ -21,12 +23,12 @@ Public Class TSucursalFE
             Else
                 Result = "ID:" & SucursalFE.Col.Id()
             End If
-            trans.Conexion.Close()
 
 
         Catch Ex As Exception
             Result = Ex.Message
         Finally
+            If trans IsNot Nothing Then trans.Conexion.Close()
             Me._Transaccion.Conexion.Close()
         End Try
         Return Result
@@ -34,9 +36,11 @@ Public Class TSucursalFE
 
     Public Function Sucursal_Modify(pConexion As String, pDatos As TRegSucursalFE) As String
         Dim Result = ""
+        Dim trans As AccesoDatos.TTransaction = Nothing
 
         Try
-            Dim trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
+            If Not ValidarConexion(pConexion) Then Return "Conexion invalid!"
+            trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
             Dim SucursalFE = New FacturacionElectronica.TSucursal_FE(trans.Conexion, Me._Transaccion.Conexion)
             SucursalFE.Col() = pDatos
 
@@ -44,12 +48,12 @@ Public Class TSucursalFE
                 Result = SucursalFE.MSG_Error
             End If
 
-            trans.Conexion.Close()
 
 
         Catch Ex As Exception
             Result = Ex.Message
         Finally
+            If trans IsNot Nothing Then trans.Conexion.Close()
             Me._Transaccion.Conexion.Close()
         End Try
         Return Result
@@ -57,9 +61,11 @@ Public Class TSucursalFE
 
     Public Function Sucursal_Remove(pConexion As String, pDatos As TRegSucursalFE) As String
         Dim Result = ""
+        Dim trans As AccesoDatos.TTransaction = Nothing
 
         Try
-            Dim trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
+            If Not ValidarConexion(pConexion) Then Return "Conexion invalid!"
+            trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
             Dim SucursalFE = New FacturacionElectronica.TSucursal_FE(trans.Conexion, Me._Transaccion.Conexion)
             SucursalFE.Col() = pDatos
 
@@ -67,12 +73,12 @@ Public Class TSucursalFE
                 Result = SucursalFE.MSG_Error
             End If
 
-            trans.Conexion.Close()
 
 
         Catch Ex As Exception
             Result = Ex.Message
         Finally
+            If trans IsNot Nothing Then trans.Conexion.Close()
             Me._Transaccion.Conexion.Close()
         End Try
         Return Result
@@ -80,22 +86,23 @@ Public Class TSucursalFE
 
     Public Function Sucursal_ListKey(pConexion As String, pId As Integer) As TRegSucursalFE
         Dim Result As TRegSucursalFE = Nothing
+        Dim trans As AccesoDatos.TTransaction = Nothing
 
         Try
 
             If ValidarConexion(pConexion) Then
-                Dim trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
+                trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
                 Dim Col = New FacturacionElectronica.TSucursal_FE(trans.Conexion, Me._Transaccion.Conexion)
                 Col.Col.Id = pId
                 If Col.ListKey() Then
                     Result = Col.Col
                 End If
-                trans.Conexion.Close()
             End If
 
         Catch ex As Exception
             Result = Nothing
         Finally
+            If trans IsNot Nothing Then trans.Conexion.Close()
             Me._Transaccion.Conexion.Close()
         End Try
         Return Result
@@ -103,14 +110,15 @@ Public Class TSucursalFE
 
     Public Function Sucursal_Lista(pConexion As String, pParam As ParamFilter) As List(Of TRegSucursalFE)
         Dim aReturn As List(Of TRegSucursalFE) = Nothing
+        Dim trans As AccesoDatos.TTransaction = Nothing
 
         Try
-            Dim trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
+            trans = New AccesoDatos.TTransaction(AccesoDatos.GalvoVel.bdFacturacionElectronica.ToString(), "")
             aReturn = (New FacturacionElectronica.TSucursal_FE(trans.Conexion, Me._Transaccion.Conexion)).Lista(pParam)
-            trans.Conexion.Close()
         Catch Ex As Exception
             aReturn = Nothing
         Finally
+            If trans IsNot Nothing Then trans.Conexion.Close()
             Me._Transaccion.Conexion.Close()
         End Try
 
