@@ -144,7 +144,7 @@ Partial Public Class TCXCRecibo
 
             '//Creamos la expresion utilizada para actualizar el saldo del cliente, 
             '//esta valida que el saldo_acreedor minuye el monto, si no lo reduce a cero(0)
-            UpdateSaldo_Cliente = New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Resta, New TValue(_Cols.Monto))
+            UpdateSaldo_Cliente = New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Resta, New TValue(pMonto_Reducir))
 
             sCase = New TCase(Nothing, UpdateSaldo_Cliente)
             ' Builds CASE WHEN Saldo_Acreedor - Monto < 0.5 THEN 0 ELSE Saldo_Acreedor - Monto.
@@ -158,8 +158,8 @@ Partial Public Class TCXCRecibo
             sQuery.SetValue("Fecha_UltPago", New TValue(Now()))
             sQuery.SetValue("Fecha_UltMovi", New TValue(Now()))
 
-            ' The customer and company come from _ColsNota while the amount comes from _Cols, so
-            ' both must describe the same customer.
+            ' The customer and company come from _ColsNota while the amount is passed in by the
+            ' caller, so both must describe the same customer.
             sQuery.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(_ColsNota.Cliente))
             sQuery.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_ColsNota.Empresa))
 
