@@ -208,7 +208,7 @@ Public Class TCXCAgente
 
             Q_Agente.Selected(New TField("A", "Cadena_id", "Empresa"))
             Q_Agente.Selected(New TField("A", "Vendedor_Id", "Id_Interno"))
-            Q_Agente.Selected(New TField("A", "Vendedor_Id", "Id"))
+            Q_Agente.Selected(New TField("A", "Codigo_Interfaz", "Id"))
             Q_Agente.Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
 
             Q_Agente.From(New TFrom("Vendedor", "A", True))
