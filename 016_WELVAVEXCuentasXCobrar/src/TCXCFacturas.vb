@@ -44,7 +44,7 @@ Public Class TCXCFacturas
             'Begin Transaction
             Dim mCmd As New TInsert(_Transaccion_FAS.Conexion)
 
-            _Transaccion.BeginTransaction()
+            _Transaccion_FAS.BeginTransaction()
 
             'Carga Parámetros
 
@@ -130,11 +130,11 @@ Public Class TCXCFacturas
 
             ' Commit only after the header, all detail lines and the customer balance have been
             ' written.
-            _Transaccion.Commit()
+            _Transaccion_FAS.Commit()
             Return True
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Insert")
-            _Transaccion.RollBack()
+            _Transaccion_FAS.RollBack()
             _MsgError = ex.Message
             Return False
         End Try
@@ -556,7 +556,8 @@ Public Class TCXCFacturas
                     _Cols.Vencimiento = _Cols.Vencimiento.AddDays(mCmd.Data.Rows(0).Item("Plazo"))
                     Return True
                 Else
-                    ' A customer that is not found returns False and leaves _MsgError as it was.
+                    ' A customer that is not found returns False with the reason in _MsgError.
+                    _MsgError = "Cliente no definido. " & _Cols.Cliente
                     Return False
                 End If
             Else
