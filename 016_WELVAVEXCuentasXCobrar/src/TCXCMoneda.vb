@@ -300,7 +300,9 @@ Public Class TCXCMoneda
         _Cols.Base = CBool(Row("Es_Base"))
         _Cols.Actualizacion = CDate(Row("Fecha_Actualizacion"))
         _Cols.Codigo = CInt(Row("Codigo"))
-        _Cols.Empresas = CLng(Row("Empresas"))
+        If Row.Table.Columns.Contains("Empresas") Then
+            _Cols.Empresas = CLng(Row("Empresas"))
+        End If
 
         Row = Nothing
     End Sub
