@@ -141,9 +141,9 @@ Public Class TCXCNotas
             'Actualizamos las Facturas
 
             Query = New TQuery(_Transaccion_FAS.Conexion)
-            ' The balance is read as an absolute value, so a stored -250 is treated as 250.
-            ' The check below therefore passes for any nonzero balance.
-            Query.Selected(New TAbs(New TField("Saldo"), "Saldo"))
+            ' The balance is read with its sign, so a stored -250 stays -250.
+            ' The check below therefore passes only for a positive balance.
+            Query.Selected(New TField("Saldo"))
             Query.From(New TFrom("CxC_Facturas", True))
             Query.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             Query.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(TipoDocumento.Facturas))
@@ -173,9 +173,9 @@ Public Class TCXCNotas
                         Ins.Into("TipoDocDetalle", New TValue(TipoDocumento.Facturas))
                         Ins.Into("NumDocDetalle", New TValue(_Fact_Origen))
                         Ins.Into("Fecha", New TValue(Now))
-                        ' The payment is recorded from the note's Saldo, while the new balance
-                        ' above was reduced by Monto.
-                        Ins.Into("Abono", New TValue(_Cols.Saldo))
+                        ' The payment is recorded from the note's Monto, the same amount by
+                        ' which the new balance above was reduced.
+                        Ins.Into("Abono", New TValue(_Cols.Monto))
                         Ins.Into("Saldo_DocDetalle", New TValue(Saldo_Nuevo))
                         ' The currency is fixed at 1 regardless of the note's Moneda.
                         Ins.Into("Moneda_DocDetalle", New TValue(1))
@@ -772,7 +772,7 @@ Public Class TCXCNotas
             ins.Clear()
             ins.Table = "cxc_auditoria"
 
-            ins.Into("Empresa", New TValue(_Cols.Sucursal))
+            ins.Into("Empresa", New TValue(_Cols.Empresa))
             ins.Into("TipoDocumento", New TValue(_Cols.Tipo))
             ins.Into("NumDocumento", New TValue(_Cols.Numero))
             ins.Into("Fecha", New TValue(_Cols.Fecha))
@@ -892,17 +892,18 @@ Public Class TCXCNotas
 
     ''' <summary>
     ''' The next Numero is MAX(Numero) + 1 within the same Empresa and Tipo, so a max of 41
-    ''' gives 42. No rows (NULL) or a failed query give 1. Numero is a string, so the addition
-    ''' needs a numeric value; anything else throws to the caller.
+    ''' gives 42. No rows (NULL) or a failed query give 1. Numero is a string, so it is cast to
+    ''' numeric before MAX and non-numeric values are left out.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
 
         Dim Q As TQuery
         Q = New TQuery(_Transaccion.Conexion)
-        Q.Selected(New TMax(New TField("A", "Numero"), "Maximo"))
+        Q.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Numeric), "Maximo"))
         Q.From(New TFrom("CxC_Notas", "A", True))
         Q.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
         Q.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+        Q.Where(New TField("ISNUMERIC(A.Numero)"), OperadoresFiltros.Igual, New TValue(1))
 
         If Q.Open Then
 
@@ -970,7 +971,7 @@ Public Class TCXCNotas
     End Function
 
     ''' <summary>
-    ''' Looks up the customer by Numero alone, without Empresa, and uses the first row returned.
+    ''' Looks up the customer by Empresa and Numero, and uses the first row returned.
     ''' On success Cliente is replaced by that row's ID and Vencimiento moves forward by Plazo
     ''' days; a Plazo of 30 gives a date 30 days later. Running it twice would search by the ID
     ''' and add Plazo again. When no customer matches, it returns False without setting
@@ -985,6 +986,7 @@ Public Class TCXCNotas
             Q.Selected(New TField("ID"))
             Q.Selected(New TField("Plazo"))
             Q.From(New TFrom("cxc_clientes", True))
+            Q.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             Q.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente))
 
 
