@@ -54,13 +54,19 @@ Partial Public Class TCXCRecibo
                             ' The order is net amount, then commission expense, then withholding,
                             ' each on its own line and account. The increment at the end of the
                             ' loop moves past the third line.
-                            Error_Act = Not InsertaCuentaContable(iLinea, ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Tarjeta, Tarjeta, Autorizador), Query.Data.Rows(0).Item("Monto"), pDescripcion)
+                            Dim Cuenta_Id As Integer = ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Tarjeta, Tarjeta, Autorizador)
+                            If Cuenta_Id = 0 Then Throw New Exception(_MsgError)
+                            Error_Act = Not InsertaCuentaContable(iLinea, Cuenta_Id, Query.Data.Rows(0).Item("Monto"), pDescripcion)
                             If Error_Act Then Return False
                             iLinea += 1
-                            Error_Act = Not InsertaCuentaContable(iLinea, ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Gasto, Tarjeta, Autorizador), Query.Data.Rows(0).Item("Comision"), pDescripcion)
+                            Cuenta_Id = ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Gasto, Tarjeta, Autorizador)
+                            If Cuenta_Id = 0 Then Throw New Exception(_MsgError)
+                            Error_Act = Not InsertaCuentaContable(iLinea, Cuenta_Id, Query.Data.Rows(0).Item("Comision"), pDescripcion)
                             If Error_Act Then Return False
                             iLinea += 1
-                            Error_Act = Not InsertaCuentaContable(iLinea, ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Retencion, Tarjeta, Autorizador), Query.Data.Rows(0).Item("Retencion"), pDescripcion)
+                            Cuenta_Id = ObtenerCuentaTarjetas(_Cols.Emp_Id, _Cols.Sucursal, Tipo_Cuenta_Tarjeta.Retencion, Tarjeta, Autorizador)
+                            If Cuenta_Id = 0 Then Throw New Exception(_MsgError)
+                            Error_Act = Not InsertaCuentaContable(iLinea, Cuenta_Id, Query.Data.Rows(0).Item("Retencion"), pDescripcion)
                             If Error_Act Then Return False
                         Else
                             ' No rate row for this company, card and authorizer is treated as an
@@ -89,7 +95,7 @@ Partial Public Class TCXCRecibo
 
     ''' <summary>
     ''' Returns the catalog ID of the card account, or 0 on any failure instead of throwing.
-    ''' _MsgError holds the reason, except when the catalog query fails to open.
+    ''' _MsgError holds the reason.
     ''' </summary>
     Private Function ObtenerCuentaTarjetas(ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pCual As Tipo_Cuenta_Tarjeta, ByVal pTarjeta As Integer, ByVal pAutorizador As Integer) As Integer
         Try
@@ -136,6 +142,7 @@ Partial Public Class TCXCRecibo
                             Return 0
                         End If
                     Else
+                        _MsgError = Query_FAS.MSG_Error
                         Return 0
                     End If
                 Else
