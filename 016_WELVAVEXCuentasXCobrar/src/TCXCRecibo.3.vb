@@ -227,7 +227,9 @@ Partial Public Class TCXCRecibo
                         _Transaccion_FAS.Commit()
                     End If
                 Catch ex As Exception
-
+                    Save_Msg(Me, ex.Message, "Aplicar")
+                    _MsgError = ex.Message
+                    Return False
                 End Try
 
                 'Recalcula las facturas vencidas
