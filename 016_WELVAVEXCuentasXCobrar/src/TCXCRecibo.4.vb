@@ -91,9 +91,12 @@ Partial Public Class TCXCRecibo
                     ' keys.
                     lQuery_FAS.Where(New TField("A", "ID"), Comparacion.Igual, New TValue(_Cols.Cliente))
 
+                    _Cols.Cliente_id = 0
+                    _Cols.Cliente_Nombre = String.Empty
+                    _Cols.Cobrador_Nombre = String.Empty
                     If lQuery_FAS.Open() Then
-                        ' If the client or collector is not found, their name fields keep
-                        ' their previous values and the method still returns True.
+                        ' If the client or collector is not found, their fields stay
+                        ' empty and the method still returns True.
                         If lQuery_FAS.RowCount > 0 Then
                             _Cols.Cliente_id = CInt(lQuery_FAS.Data.Rows(0)("Numero"))
                             _Cols.Cliente_Nombre = CStr(lQuery_FAS.Data.Rows(0)("Nombre"))
