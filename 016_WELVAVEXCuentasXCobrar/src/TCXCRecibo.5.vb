@@ -168,7 +168,7 @@ Partial Public Class TCXCRecibo
                 .Selected(New TField("RSE", "FechaTransaccion", "Fecha"))
                 .Selected(New TField("V", "Vendedor_Id", "IdVendedor"))
                 .Selected(New TField("V", "Vendedor_Nombre_Completo", "Vendedor"))
-                .Selected(New TField("RSE", "Mensaje", "Documento"))
+                .Selected(New TField("RSE", "Mensaje", "Mensaje"))
                 .Selected(New TField("RSE", "pReferencia", "Telefono"))
                 .Selected(New TField("RSE", "NumAutorizacion", "Llave"))
                 .Selected(New TField("RSE", "pMonto", "Monto"))
