@@ -95,9 +95,8 @@ Partial Public Class TCXCRecibo
 
             upd = New TUpdate(_Transaccion_FAS.Conexion)
             upd.Table = "cxc_Cuotas"
-            ' Monto is overwritten with this receipt's converted amount, not added to the existing
-            ' quota.
-            upd.SetValue("Monto", New TValue(monto))
+            ' This receipt's converted amount is added to the existing quota.
+            upd.SetValue("Monto", New TExpOperation(New TField("Monto"), OperacionExp.Suma, New TValue(monto)))
             upd.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
             upd.Where(New TField("Agente"), 0, New TValue(ads.Col.ID))
             upd.Where(New TField("Tipo"), 0, New TValue(2))
