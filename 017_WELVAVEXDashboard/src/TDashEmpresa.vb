@@ -312,7 +312,7 @@ Public Class TDashEmpresa
         With _Data.Tables(0).Rows(0)
             _Cols.Emp_Id = .Item("Emp_Id")
             _Cols.Calendario_Id = .Item("Calendario_Id")
-            _Cols.Nombre = .Item("Emp_Nombre")
+            _Cols.Nombre = IIf(Not IsDBNull(.Item("Emp_Nombre")), .Item("Emp_Nombre"), "")
             _Cols.Cedula = .Item("Emp_Cedula")
             _Cols.Direccion = .Item("Emp_Direccion")
             _Cols.Email = .Item("Emp_Email")
@@ -322,8 +322,6 @@ Public Class TDashEmpresa
             _Cols.Mision = .Item("Emp_Mision")
             _Cols.Razon_Social = .Item("Emp_Razon_Social")
             _Cols.Nombre_Comercial = .Item("Emp_Nombre_Comercial")
-            ' Writes Nombre again so that a null name ends up as an empty string.
-            _Cols.Nombre = IIf(Not IsDBNull(.Item("Emp_Nombre")), .Item("Emp_Nombre"), "")
         End With
     End Sub
 
