@@ -153,8 +153,8 @@ Public Class TDashSegModulo
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim SQL As New TQuery(_Transaccion.Conexion)
-        SQL.Selected(New TMax(New TField("A", "Suc_Id"), "Maximo"))
-        SQL.From(New TFrom("Sucursal", "A", True))
+        SQL.Selected(New TMax(New TField("A", "Modulo_Id"), "Maximo"))
+        SQL.From(New TFrom("Seg_Modulo", "A", True))
 
         If SQL.Open Then
             If IsDBNull(SQL.Data.Rows(0)("Maximo")) Then
