@@ -138,8 +138,8 @@ Public Class TDashSegRol
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim SQL As New TQuery(_Transaccion.Conexion)
-        SQL.Selected(New TMax(New TField("A", "Nivel1_id"), "Maximo"))
-        SQL.From(New TFrom("Nivel1", "A", True))
+        SQL.Selected(New TMax(New TField("A", "Rol_Id"), "Maximo"))
+        SQL.From(New TFrom("Seg_Rol", "A", True))
 
         If SQL.Open Then
             If IsDBNull(SQL.Data.Rows(0)("Maximo")) Then
