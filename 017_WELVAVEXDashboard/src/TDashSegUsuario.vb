@@ -145,6 +145,7 @@ Public Class TDashSegUsuario
                     _Cols.Expira = regUsuario.Expira
                     _Cols.Forzar_Politica_Pw = regUsuario.Forzar_Politica_Pw
                     _Cols.Cambiar_Pw_Siguiente_Ingreso = regUsuario.Cambiar_Pw_Siguiente_Ingreso
+                    _Cols.Puede_Cambiar_Pw = regUsuario.Puede_Cambiar_Pw
 
                     _Cols.Cuenta_Deshabilitada = regUsuario.Cuenta_Deshabilitada
                     _Cols.Cuenta_Bloqueada = regUsuario.Cuenta_Bloqueada
@@ -173,7 +174,7 @@ Public Class TDashSegUsuario
     Protected Overrides Function GetNext_Identity() As Long
         Dim identity As TQuery = New TQuery(_Transaccion.Conexion)
         With identity
-            .Selected(New TMax(New TField("A", "Nivel1_id"), "Maximo"))
+            .Selected(New TMax(New TField("A", "Usuario_Id"), "Maximo"))
             .From(New TFrom("Seg_Usuario", "A", True))
 
             If .Open Then
@@ -324,7 +325,7 @@ Public Class TDashSegUsuario
         Dim j As Int16
         Dim c() As Char = s.ToCharArray
         For Each temp In c
-            retorno_encriptado(j) = CByte(AscW(temp))
+            retorno_encriptado(j) = CByte(AscW(temp) And &HFF)
             j += 1
         Next
 
@@ -454,7 +455,7 @@ Public Class TDashSegUsuario
                             Return True
                         End If
 
-                        If .Cuenta_Bloqueada = True And .Cuenta_Bloqueada_Hasta > Now.Date Then
+                        If .Cuenta_Bloqueada = True And .Cuenta_Bloqueada_Hasta > Now Then
                             _Cols.Mensaje = "Su Cuenta ha sido Bloqueada hasta " + Format(.Cuenta_Bloqueada_Hasta, "dd/MM/yyyy") + ". Comuníquese con el administrador del sistema."
                             Return True
                         End If
