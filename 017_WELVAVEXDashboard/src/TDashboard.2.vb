@@ -33,8 +33,7 @@ Public Class TDashParametroSeguridad
     End Property
 
     ''' <summary>
-    ''' Writes a single row from the current _Cols values. The Bitacora columns are not written
-    ''' here.
+    ''' Writes a single row from the current _Cols values, including the Bitacora columns.
     ''' </summary>
     Public Overrides Function Insert() As Boolean
         Try
@@ -46,6 +45,8 @@ Public Class TDashParametroSeguridad
                 .Into("Longitud", New WELVAVEX.AccesoDatos.TValue(_Cols.Longitud))
                 .Into("Historia", New WELVAVEX.AccesoDatos.TValue(_Cols.Historia))
                 .Into("Vigencia", New WELVAVEX.AccesoDatos.TValue(_Cols.Vigencia))
+                .Into("Bitacora_Exitos", New WELVAVEX.AccesoDatos.TValue(_Cols.Exitos))
+                .Into("Bitacora_Fallidos", New WELVAVEX.AccesoDatos.TValue(_Cols.Fallidos))
                 .Into("Max_Dia_Cambio_Pw", New WELVAVEX.AccesoDatos.TValue(_Cols.Max_Dia_Cambio_Pw))
                 .Into("Bloquear_Cuenta_Intentos_Fallidos", New WELVAVEX.AccesoDatos.TValue(_Cols.Bloquear_Cuenta_Intentos_Fallidos))
                 .Into("Cantidad_Intentos_Fallidos", New WELVAVEX.AccesoDatos.TValue(_Cols.Cantidad_Intentos_Fallidos))
@@ -199,9 +200,10 @@ Public Class TDashParametroSeguridad
             If Remove() Then
                 For Each lsegSeg As TRegParamSeguridadDash In pListaParam
                     ' _Cols is reused for every entry, and Insert reads it at call time, so all
-                    ' fields must be assigned before Insert. Exitos and Fallidos are not copied
-                    ' and keep whatever _Cols already held.
+                    ' fields must be assigned before Insert.
                     _Cols.Longitud = lsegSeg.Longitud
+                    _Cols.Exitos = lsegSeg.Exitos
+                    _Cols.Fallidos = lsegSeg.Fallidos
                     _Cols.Historia = lsegSeg.Historia
                     _Cols.Vigencia = lsegSeg.Vigencia
                     _Cols.Max_Dia_Cambio_Pw = lsegSeg.Max_Dia_Cambio_Pw
