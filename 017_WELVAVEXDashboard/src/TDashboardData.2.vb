@@ -74,6 +74,7 @@ Partial Public Class TDashboardData
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("F", "Emp_Id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("F", "Nivel1_id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel2_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("F", "Nivel2_id"))
+                .Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("G", "Emp_Id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("G", "Nivel1_id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel2_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("G", "Nivel2_id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel3_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("G", "Nivel3_id"))
