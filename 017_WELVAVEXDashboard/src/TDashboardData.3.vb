@@ -19,10 +19,11 @@ Partial Public Class TDashboardData
         ' 1900-01-01 is returned when there are no targets, the user has no branches, or an error
         ' occurs. Callers must treat it as "no date".
         Dim MaxFechaGeneacion As Date = "1900-01-01"
+        Dim transaccion As TTransaction = Nothing
 
         Try
             'Obtener Sucursales de los cuales tiene acceso el usuario dado el Rol
-            Dim transaccion As New TTransaction(GalvoVel.Basedatos.ToString, "")
+            transaccion = New TTransaction(GalvoVel.Basedatos.ToString, "")
             Dim usuarios As New TSegUsuario(transaccion.Conexion)
 
             If (usuarios.Obtener_Localizacion(pRol_Id, pUsuario_Id)) Then
@@ -71,6 +72,8 @@ Partial Public Class TDashboardData
             ' default value or False.
             _MsgError = ex.Message
             Return MaxFechaGeneacion
+        Finally
+            If transaccion IsNot Nothing Then transaccion.Conexion.Close()
         End Try
     End Function
 
@@ -84,12 +87,13 @@ Partial Public Class TDashboardData
     ''' <param name="pUsuario_Id">Usuario que hace la consulta</param>
     Public Function Lista_Metas_XML(ByRef listaRetorno As List(Of TRegMetasDashboard), pPeriodo As String, pEmp_Id As Integer, pRol_Id As Integer, pUsuario_Id As Integer) As Boolean
         Dim userSuc As New List(Of Integer)
+        Dim transaccion As TTransaction = Nothing
 
         Try
             Dim listaRegMetas As List(Of TRegMetasDashboard)
 
             'Obtener Sucursales de los cuales tiene acceso el usuario dado el Rol
-            Dim transaccion As New TTransaction(GalvoVel.Basedatos.ToString, "")
+            transaccion = New TTransaction(GalvoVel.Basedatos.ToString, "")
             Dim usuarios As New TSegUsuario(transaccion.Conexion)
 
             If (usuarios.Obtener_Localizacion(pRol_Id, pUsuario_Id)) Then
@@ -173,6 +177,8 @@ Partial Public Class TDashboardData
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return False
+        Finally
+            If transaccion IsNot Nothing Then transaccion.Conexion.Close()
         End Try
 
     End Function
