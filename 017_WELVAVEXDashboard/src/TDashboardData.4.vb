@@ -126,7 +126,7 @@ Partial Public Class TDashboardData
             compra.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ''se hizoe sta modificacion para que solo jale los 3 mese anteriores
-            compra.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(Now.AddDays(-91)))
+            compra.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(Now.Date.AddDays(-91)))
 
             '#End Region
 
