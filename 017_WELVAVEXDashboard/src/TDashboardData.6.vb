@@ -145,10 +145,11 @@ Partial Public Class TDashboardData
                                   .FechaGeneracion = A("TicketPromedio_Fecha_Generacion")
                               }).ToList()
 
-                ' The count is checked before the branch filter, so the filtered set can still be
-                ' empty.
+                ' The branch filter is applied before the count is checked, so Max never sees an
+                ' empty set.
+                tickets = (From L In tickets Where listaSucursales.Contains(L.Suc_Id) Select L).ToList()
                 If tickets.Count > 0 Then
-                    fecha = (From L In tickets Where listaSucursales.Contains(L.Suc_Id) Select L.FechaGeneracion).Max()
+                    fecha = (From L In tickets Select L.FechaGeneracion).Max()
                 End If
 
             End If
