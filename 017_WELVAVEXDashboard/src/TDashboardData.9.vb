@@ -335,6 +335,7 @@ Partial Public Class TDashboardData
       ' file.
       reader.XmlResolver = Nothing
 
+      Try
       If ser.CanDeserialize(reader) Then
 
          Dim obj As Object = DirectCast(ser.Deserialize(reader), T)
@@ -348,6 +349,9 @@ Partial Public Class TDashboardData
          Return Nothing
 
       End If
+      Finally
+         reader.Close()
+      End Try
 
    End Function
 
