@@ -111,7 +111,7 @@ Partial Public Class TEcoArticulo
                 For Each row As DataRow In qEcommerce_Art_Img.Data.Rows
                     Dim regVistoxArt As New TRegEcoArticulo
                     regVistoxArt.Articulo_Id = row("Articulo_Id")
-                    regVistoxArt.Nombre = row("Articulo_Nombre")
+                    regVistoxArt.Nombre = If(IsDBNull(row("Articulo_Nombre")), String.Empty, CStr(row("Articulo_Nombre")))
                     ' CDbl and CInt throw on a NULL value; the catch then makes the whole call
                     ' return Nothing.
                     regVistoxArt.Precio1 = CDbl(row("AxS_Precio1"))
