@@ -206,8 +206,8 @@ Partial Public Class TEcoArticulo
                 .From(New TFrom(xQrSelect, "tmp"))
                 ' id = 1 keeps exactly one row per product, the one with its main image.
                 .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
-                ' Results are sorted by ascending Score, with ties broken by name.
-                .OrdenBy(New TField("tmp", "Score"))
+                ' Results are sorted by descending Score, with ties broken by name.
+                .OrdenBy(New TField("tmp", "Score"), TipoOrden.Desc)
                 .OrdenBy(New TField("tmp", "Articulo_Nombre"))
             End With
 
