@@ -134,12 +134,12 @@ Partial Public Class TEcoArticulo
                         Temp.Precio1 = CDbl(Dr("AxS_Precio1"))
                         Temp.Categoria_Id = CInt(Dr("Categoria_Id"))
                         Temp.Categoria_Nombre = CStr(Dr("Categoria_Nombre"))
-                        Temp.Departamento_Id = CInt(Dr("Depto_Id"))
-                        Temp.Departamento_Nombre = CStr(Dr("Depto_Nombre"))
-                        Temp.SubCategoria_Id = CInt(Dr("SubCategoria_Id"))
-                        Temp.SubCategoria_Nombre = CStr(Dr("SubCategoria_Nombre"))
-                        ' Imagen_Path is the only column checked for DBNull. A null in any other
-                        ' column throws, and the call then returns Nothing.
+                        Temp.Departamento_Id = CInt(IIf(IsDBNull(Dr("Depto_Id")), 0, Dr("Depto_Id")))
+                        Temp.Departamento_Nombre = CStr(IIf(IsDBNull(Dr("Depto_Nombre")), Nothing, Dr("Depto_Nombre")))
+                        Temp.SubCategoria_Id = CInt(IIf(IsDBNull(Dr("SubCategoria_Id")), 0, Dr("SubCategoria_Id")))
+                        Temp.SubCategoria_Nombre = CStr(IIf(IsDBNull(Dr("SubCategoria_Nombre")), Nothing, Dr("SubCategoria_Nombre")))
+                        ' Imagen_Path and the department and subcategory columns are checked for
+                        ' DBNull. A null in any other column throws, and the call then returns Nothing.
                         Temp.Imagen = CStr(IIf(IsDBNull(Dr("Imagen_Path")), Nothing, Dr("Imagen_Path")))
                         Temp.EsPadre = CInt(Dr("EsPadre"))
 
