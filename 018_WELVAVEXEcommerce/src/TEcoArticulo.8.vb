@@ -219,12 +219,12 @@ Partial Public Class TEcoArticulo
                         pRegEcoArticulos.Nombre = rw("Articulo_Nombre")
                         pRegEcoArticulos.Precio1 = rw("AxS_Precio1")
                         pRegEcoArticulos.PrecioMaximo = rw("Articulo_Precio_Maximo")
-                        pRegEcoArticulos.Categoria_Id = rw("Categoria_Id")
-                        pRegEcoArticulos.Categoria_Nombre = rw("Categoria_Nombre")
+                        pRegEcoArticulos.Categoria_Id = IIf(IsDBNull(rw("Categoria_Id")), Nothing, rw("Categoria_Id"))
+                        pRegEcoArticulos.Categoria_Nombre = IIf(IsDBNull(rw("Categoria_Nombre")), Nothing, rw("Categoria_Nombre"))
                         pRegEcoArticulos.SubCategoria_Id = rw("SubCategoria_Id")
                         pRegEcoArticulos.Departamento_Id = rw("Depto_Id")
-                        ' A null image path becomes Nothing. The other columns are assigned as
-                        ' read.
+                        ' A null image path or category column becomes Nothing. The other
+                        ' columns are assigned as read.
                         pRegEcoArticulos.Imagen = IIf(IsDBNull(rw("Imagen_Path")), Nothing, rw("Imagen_Path"))
                         pLista_retorno.Add(pRegEcoArticulos)
                     Next
