@@ -257,8 +257,9 @@ Partial Public Class TEcoArticulo
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
-            ' On an exception the error message is returned where an article Id is expected.
-            Return _MsgError
+            ' On an exception an empty string (no variation) is returned; the message is kept in
+            ' _MsgError.
+            Return ""
         End Try
 
     End Function
