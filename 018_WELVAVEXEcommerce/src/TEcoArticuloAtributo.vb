@@ -58,10 +58,8 @@ Public Class TEcoArticuloAtributo
             Q1.From(New TFrom("Eco_Atributo", "B", True))
 
             Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            If (Param.TipoFiltro = TParam.Todos) Then
-                Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-                Q1.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
-            End If
+            Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
+            Q1.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
 
             If (Q1.Open = True) Then
                 If (Q1.Data.Rows.Count > 0) Then
