@@ -860,8 +860,7 @@ Public Class TEcommerce
 #End Region
 #Region "DELETE_ECO_ARTICULO_IMAGENES"
     ''' <summary>
-    ''' The value passed as pImagen_Id is stored in Imagen_Path. The row is therefore found by
-    ''' company and image path, not by Imagen_Id.
+    ''' The row is found by company and Imagen_Id (the id Imagen_Insert returns).
     ''' </summary>
     Public Function Imagen_Delete(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pImagen_Id As String) As String
         Dim _Error As String = ""
@@ -869,7 +868,7 @@ Public Class TEcommerce
             Dim _TEcoArticuloImagenes As TEcoArticuloImagenes
             _TEcoArticuloImagenes = New TEcoArticuloImagenes(_Transaccion.Conexion)
             _TEcoArticuloImagenes.Col.Emp_Id = pEmp_Id
-            _TEcoArticuloImagenes.Col.Imagen_Path = pImagen_Id
+            _TEcoArticuloImagenes.Col.Imagen_Id = pImagen_Id
             If Not _TEcoArticuloImagenes.Remove Then
                 _Error = _TEcoArticuloImagenes.MSG_Error
             End If

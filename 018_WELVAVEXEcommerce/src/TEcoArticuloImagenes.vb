@@ -86,9 +86,8 @@ Public Class TEcoArticuloImagenes
             Dim oDelete As New TDelete(_Transaccion.Conexion)
             oDelete.Table = "Eco_Articulo_Imagenes"
             oDelete.Where(New TField("Emp_Id"), , New TValue(_Cols.Emp_Id))
-            ' Rows are matched by company and path, not by id, so every picture of that company
-            ' with this path is deleted, whatever its article.
-            oDelete.Where(New TField("Imagen_Path"), , New TValue(_Cols.Imagen_Path))
+            ' Rows are matched by company and picture id, so only that picture is deleted.
+            oDelete.Where(New TField("Imagen_Id"), , New TValue(_Cols.Imagen_Id))
             '
             If oDelete.Execute Then
                 Return True
