@@ -104,12 +104,13 @@ Public Class TEcoArticuloSugerido
             Com.Selected(New TField("B", "Articulo_Nombre"))
             Com.From(New TFrom("Eco_Articulo_Sugerido", "A", True))
             Com.From(New TFrom("Eco_Articulo", "B", True))
-            Com.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            Com.Where(New TField("Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
-            Com.Where(New TField("Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
+            Com.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
+            Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
             ' Joins Eco_Articulo on the substitute id, so Articulo_Nombre is the substitute's
             ' name.
             Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
 
             If Com.Open() Then
                 If Com.RowCount > 0 Then
@@ -221,6 +222,7 @@ Public Class TEcoArticuloSugerido
             Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TValue(pArticuloId))
             ' The name returned is the substitute's name, joined on Sustituto_Id.
             Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
 
             ' A failed Open returns Nothing. A query with no rows returns an empty list.
             If Com.Open Then
@@ -408,6 +410,7 @@ Public Class TEcoArticuloSugerido
 
             Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(pEmp_Id))
             Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
 
             If Com.Open Then
                 For Each row As DataRow In Com.Data.Rows
