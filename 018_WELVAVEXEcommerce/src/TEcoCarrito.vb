@@ -362,6 +362,10 @@ Public Class TEcoCarrito
                 .Selected(New TField("A", "Carrito_Id"))
                 .Selected(New TField("A", "Articulo_Id"))
                 .Selected(New TField("A", "Detalle_Cantidad"))
+                .Selected(New TField("B", "Emp_Id"))
+                .Selected(New TField("B", "Socio_Id"))
+                .Selected(New TField("B", "Carrito_Fecha"))
+                .Selected(New TField("B", "Carrito_Tipo"))
                 .Selected(New TField("C", "Articulo_Nombre"))
                 .Selected(New TField("D", "Imagen_Path"))
 
