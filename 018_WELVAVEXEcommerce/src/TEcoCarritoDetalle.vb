@@ -487,7 +487,7 @@ Public Class TEcoCarritoDetalle
             pesocarrto.Where(New TField("A", "Articulo_id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_id"))
             pesocarrto.Where(New TField("A", "Carrito_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
             If pesocarrto.Open Then
-                If pesocarrto.RowCount > 0 Then
+                If pesocarrto.RowCount > 0 AndAlso Not IsDBNull(pesocarrto.Data.Rows(0)("Peso")) Then
                     Return pesocarrto.Data.Rows(0)("Peso")
                 Else
                     Return 0
@@ -546,13 +546,15 @@ Public Class TEcoCarritoDetalle
                 Else
                     Return False
                 End If
-
+            Else
+                Me._MsgError = "Se produjo un error en el servidor consultando tu lista."
+                Return False
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
 
-            Return True
+            Return False
         End Try
 
     End Function
