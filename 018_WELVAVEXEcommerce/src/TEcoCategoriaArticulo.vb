@@ -304,6 +304,7 @@ Public Class TEcoCategoriaArticulo
             ' Because this condition is in the WHERE clause, articles with no matching category
             ' row are dropped.
             query.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            query.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             query.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.LIKE, New TConjunto("'CB', 'BU'"))
 
             query.GroupBy("A", "Categoria_Id")
@@ -340,7 +341,9 @@ Public Class TEcoCategoriaArticulo
             Dim join1 As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo", "B", True)
             Dim join2 As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "C", True)
 
+            join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             join1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B", "Categoria_Id"))
+            join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             join2.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             join2.Where(New TField("C", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
