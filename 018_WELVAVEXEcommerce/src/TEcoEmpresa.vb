@@ -454,11 +454,11 @@ Public Class TEcoEmpresa
             Me._Cols.Mision = .Item("Emp_Mision")
             Me._Cols.Razon_Social = .Item("Emp_Razon_Social")
             Me._Cols.Nombre_Comercial = .Item("Emp_Nombre_Comercial")
-            Me._Cols.Facebook = .Item("Emp_Facebook")
-            Me._Cols.Youtube = .Item("Emp_Youtube")
-            Me._Cols.Instagram = .Item("Emp_Instagram")
-            Me._Cols.Twitter = .Item("Emp_Twitter")
-            Me._Cols.Pinterest = .Item("Emp_Pinterest")
+            Me._Cols.Facebook = IIf(Not IsDBNull(.Item("Emp_Facebook")), .Item("Emp_Facebook"), "")
+            Me._Cols.Youtube = IIf(Not IsDBNull(.Item("Emp_Youtube")), .Item("Emp_Youtube"), "")
+            Me._Cols.Instagram = IIf(Not IsDBNull(.Item("Emp_Instagram")), .Item("Emp_Instagram"), "")
+            Me._Cols.Twitter = IIf(Not IsDBNull(.Item("Emp_Twitter")), .Item("Emp_Twitter"), "")
+            Me._Cols.Pinterest = IIf(Not IsDBNull(.Item("Emp_Pinterest")), .Item("Emp_Pinterest"), "")
 
             ' A DBNull name becomes "", so Col.Nombre is always a string after loading.
             Me._Cols.Nombre = IIf(Not IsDBNull(.Item("Emp_Nombre")), .Item("Emp_Nombre"), "")
