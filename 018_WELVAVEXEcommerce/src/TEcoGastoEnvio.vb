@@ -122,7 +122,8 @@ Public Class TEcoGastoEnvio
         Dim Sql As AccesoDatos.TQuery
         Try
             Sql = New AccesoDatos.TQuery(_Transaccion.Conexion)
-            ' Emp_Id is not selected, so Record_Load does not read it from the row.
+            ' Emp_Id is selected so that Record_Load reads it back from the row.
+            Sql.Selected(New AccesoDatos.TField("A", "Emp_Id"))
             Sql.Selected(New AccesoDatos.TField("A", "Suc_Id"))
             Sql.Selected(New AccesoDatos.TField("A", "Gasto_Id"))
             Sql.Selected(New AccesoDatos.TField("A", "Gasto_Nombre"))
@@ -405,6 +406,7 @@ Public Class TEcoGastoEnvio
         ' Only the first row is loaded. ListKey filters by the full key, so at most one row is
         ' expected.
         Row = _Data.Tables(0).Rows(0)
+        _Cols.Emp_Id = Row("Emp_Id")
         _Cols.Suc_Id = Row("Suc_Id")
         _Cols.Gasto_Id = Row("Gasto_Id")
         _Cols.Gasto_Peso_Base_Maximo = Row("Gasto_Peso_Base_Maximo")
