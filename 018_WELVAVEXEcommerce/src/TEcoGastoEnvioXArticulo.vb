@@ -251,6 +251,8 @@ Public Class TEcoGastoEnvioXArticulo
                 Next
                 Return lst
             Else
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, qry.MSG_Error, "Lista")
+                _MsgError = qry.MSG_Error
                 Return Nothing
             End If
 
