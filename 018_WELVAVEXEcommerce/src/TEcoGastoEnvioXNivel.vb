@@ -56,6 +56,8 @@ Public Class TEcoGastoEnvioXNivel
                     ' under level 1 id 5.
                     Return InsertByNivel()
                 End If
+            Else
+                Return False
             End If
             Return True
         Catch ex As Exception
