@@ -165,8 +165,9 @@ Public Class TEcoGastoEnvioXNivel2
                     Lista = Nothing
                 End If
             Else
-                ' A failed query also gives Nothing. The reason is in MSG_Error, which is not
-                ' copied to _MsgError here.
+                ' A failed query also gives Nothing. The reason is logged and kept in _MsgError.
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, QueryT.MSG_Error, "ListFiltro")
+                _MsgError = QueryT.MSG_Error
                 Lista = Nothing
             End If
             Return Lista
@@ -227,8 +228,9 @@ Public Class TEcoGastoEnvioXNivel2
         Try
             Dim QueryT As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             QueryT.Table = "Eco_Gasto_Envio_X_Nivel2"
-            ' Only Gasto_Id is matched, with no company filter, so rows with this rule number are
-            ' deleted for every company.
+            ' Company (from Col) and rule number are matched, so only this company's rows with
+            ' this rule number are deleted.
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
             QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(pGasto_Id))
             If QueryT.Execute Then
                 Return True
