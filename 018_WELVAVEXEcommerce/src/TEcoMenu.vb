@@ -99,6 +99,7 @@ Public Class TEcoMenu
             ' Filtering on the joined category in the WHERE drops articles that have no category
             ' row or an inactive one.
             TQ_Searh.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            TQ_Searh.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             ' An article set to hide when out of stock passes only with Articulo_Existencia_Eco =
             ' 1. An article with the flag at 0 passes whatever its stock.
             TQ_Searh.WhereOR(New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing),
@@ -195,6 +196,7 @@ Public Class TEcoMenu
             TQ_Searh.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.In, New TConjunto("'CB', 'BU'"))
             TQ_Searh.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             TQ_Searh.Where(New TField("D", "Depto_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            TQ_Searh.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             TQ_Searh.WhereOR(New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing),
                              New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing), True)
             TQ_Searh.WhereOR(New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(0), Nothing), Nothing, False)
@@ -208,10 +210,10 @@ Public Class TEcoMenu
             TQ_Searh.GroupBy("C", "Categoria_Nombre")
             TQ_Searh.GroupBy("C", "Categoria_Etiqueta_Titulo")
 
-            ' Rows sort by category name before department name, so entries of one department need
-            ' not be adjacent. Callers cannot rely on order to group them.
-            TQ_Searh.OrdenBy("C", "Categoria_Nombre", TipoOrden.Ascendente)
+            ' Rows sort by department name before category name, so entries of one department are
+            ' adjacent.
             TQ_Searh.OrdenBy("D", "Depto_Nombre", TipoOrden.Ascendente)
+            TQ_Searh.OrdenBy("C", "Categoria_Nombre", TipoOrden.Ascendente)
 
             If TQ_Searh.Open() Then
                 For Each Row As DataRow In TQ_Searh.Data.Rows
