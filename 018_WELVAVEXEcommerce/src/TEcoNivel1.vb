@@ -195,7 +195,7 @@ Public Class TEcoNivel1
                     For Each Record In Consulta.Data.Rows
                         Registro = New TRegEcoNivel1
                         Registro.Nivel1_Id = Record("Id")
-                        Registro.Nombre = Record("Nombre")
+                        Registro.Nombre = IIf(Not IsDBNull(Record("Nombre")), Record("Nombre"), "")
                         Lista.Add(Registro)
                     Next
                 Else
