@@ -58,13 +58,13 @@ Public Class TEcoOrden
             Dim JTmp1 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Detalle", "B", True)
             JTmp1.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
 
-            Dim JTmp2 As New TJoin(TTipoJoin.INNER_JOIN, "Eco_Articulo_Imagenes", "C", True)
+            Dim JTmp2 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_Imagenes", "C", True)
             JTmp2.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
 
             Dim JTmp4 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Pago", "D", True)
             JTmp4.Where(New TField("A", "Venta_id"), TOperador.Igual, New TField("D", "Venta_id"))
 
-            Dim JTmp5 As New TJoin(TTipoJoin.INNER_JOIN, "Eco_Tipo_Tarjeta", "E", True)
+            Dim JTmp5 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Tipo_Tarjeta", "E", True)
             JTmp5.Where(New TField("D", "Tipo_Id"), TOperador.Igual, New TField("E", "Tipo_Id"))
 
             Dim SelEstados As New TQuery(_Transaccion.Conexion)
@@ -171,10 +171,10 @@ Public Class TEcoOrden
                         regEcoOrden.Cantidad_Despacho = _Dot("Venta_Cantidad_Despacho")
                         regEcoOrden.Articulo_Imagen = IIf(IsDBNull(_Dot("Imagen_Path")) = True, Nothing, _Dot("Imagen_Path"))
                         regEcoOrden.GastoEnvio = _Dot("Venta_Gasto_Monto")
-                        regEcoOrden.Total = _Dot("Pago_Monto")
-                        regEcoOrden.Forma_Pago_Id = _Dot("Forma_Pago_Id")
+                        regEcoOrden.Total = IIf(IsDBNull(_Dot("Pago_Monto")) = True, 0, _Dot("Pago_Monto"))
+                        regEcoOrden.Forma_Pago_Id = IIf(IsDBNull(_Dot("Forma_Pago_Id")) = True, 0, _Dot("Forma_Pago_Id"))
                         regEcoOrden.TipoTarjeta = If(IsDBNull(_Dot("Tipo_Nombre")) = True, String.Empty, _Dot("Tipo_Nombre"))
-                        regEcoOrden.NumeroTarjeta = Strings.Right(DesencriptarPL(_Dot("Pago_Referencia2"), _Dot("Pago_Hash")), 4)
+                        If Not IsDBNull(_Dot("Pago_Referencia2")) Then regEcoOrden.NumeroTarjeta = Strings.Right(DesencriptarPL(_Dot("Pago_Referencia2"), _Dot("Pago_Hash")), 4)
 
                         Lst.Add(regEcoOrden)
                     Next
@@ -408,7 +408,7 @@ Public Class TEcoOrden
             Dim JDetalle As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Detalle", "B", True)
             JDetalle.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
 
-            Dim JImagenes As New TJoin(TTipoJoin.INNER_JOIN, "Eco_Articulo_Imagenes", "C", True)
+            Dim JImagenes As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_Imagenes", "C", True)
             JImagenes.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
 
             Dim JEmpSuc As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_x_Sucursal", "D", True)
