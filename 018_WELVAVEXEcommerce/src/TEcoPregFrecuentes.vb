@@ -223,7 +223,7 @@ Public Class TEcoPregFrecuentes
                         Dim Registro As New TRegEcoPregFrecuentes
                         Registro.PregFrec_Id = row("Id")
                         Registro.Nombre = row("Nombre")
-                        Registro.PregFrec_Descripcion = row("Descripcion")
+                        Registro.PregFrec_Descripcion = IIf(Not IsDBNull(row("Descripcion")), row("Descripcion"), "")
                         Registro.PregFrec_Orden = row("Orden")
                         ListaPregFrecuentes.Add(Registro)
                     Next
