@@ -105,8 +105,8 @@ Public Class TEcoSincronizacion
         Try
             Dim _TablaConfiguracion As DataTable
             ' An empty name returns every configured table. The filter compares the
-            ' upper-cased column with pTabla_Nombre as given, so a name in lower or mixed case
-            ' matches no row and the method returns False.
+            ' upper-cased column with the upper-cased pTabla_Nombre, so the name matches in
+            ' any case.
             _TablaConfiguracion = Sincronizar_Tablas_ConsultarTablas(pTabla_Nombre, TipoOrden.ASC)
 
             If Not IsNothing(_TablaConfiguracion) AndAlso _TablaConfiguracion.Rows.Count > 0 Then
@@ -510,7 +510,7 @@ Public Class TEcoSincronizacion
 
             'este proceso obtendra los registros que fueron eliminados del datacenter para borrarlos de la tabla ecommerce
             Dim Tabla As New WELVAVEX.Catalogos.TBitTablaBorrar(_ConexionOrigen)
-            Dim _Lista As List(Of WELVAVEX.AccesoTablas.TRegBitTablaBorrar) = Tabla.ListaPorSincronizar(String.Empty, "Chat_Sincroniza_Tablas", "Tabla_Origen_Nombre", _Fecha_Ultima_Sincronizacion)
+            Dim _Lista As List(Of WELVAVEX.AccesoTablas.TRegBitTablaBorrar) = Tabla.ListaPorSincronizar(String.Empty, "Eco_Sincroniza_Tablas", "Tabla_Origen_Nombre", _Fecha_Ultima_Sincronizacion)
 
             If Not IsNothing(_Lista) AndAlso _Lista.Count > 0 Then
 
@@ -530,7 +530,7 @@ Public Class TEcoSincronizacion
                         ' deletion log must match the configuration spelling exactly.
                         If _dic.ContainsKey(_Row_Tabla("Tabla_Origen_Nombre")) Then
                             'proceso para borrar los registros encontrados en la tabla de bit y actualizar pTabla_Destino_Nombre
-                            Sincronizar_Tablas_BorrarDatosTabla(_Row_Tabla("Tabla_Origen_Nombre"),
+                            Sincronizar_Tablas_BorrarDatosTabla(_Row_Tabla("Tabla_Destino_Nombre"),
                                                                 _Row_Tabla("Tabla_Nombre_Consecutivo"),
                                                                 _dic(_Row_Tabla("Tabla_Origen_Nombre")))
                         End If
@@ -553,8 +553,8 @@ Public Class TEcoSincronizacion
         Try
             'la tabla web debe de tener cuando menos un campo key primary
             Dim Delete As New TDelete(_ConexionDestino)
-            ' The delete targets Tabla_Origen_Nombre on the destination connection, so the
-            ' store table must carry that same name and the sequence column.
+            ' The delete targets Tabla_Destino_Nombre on the destination connection, so the
+            ' store table must carry the sequence column.
             Delete.Table = pTabla_Nombre
             Delete.Where(New TField(Tabla_Nombre_Consecutivo), OperadoresFiltros.IN, New TConjunto(Consecutivos))
             If Delete.Execute Then
@@ -595,7 +595,7 @@ Public Class TEcoSincronizacion
                 .From(New TFrom("Eco_Sincroniza_Tablas", "A", True))
 
                 If Not String.IsNullOrEmpty(pTabla_Nombre) Then
-                    .Where(New TUpper(New TField("A", "Tabla_Origen_Nombre")), OperadoresFiltros.IGUAL, New TValue(pTabla_Nombre))
+                    .Where(New TUpper(New TField("A", "Tabla_Origen_Nombre")), OperadoresFiltros.IGUAL, New TValue(pTabla_Nombre.ToUpper))
                 End If
 
                 .OrdenBy("A", "Tabla_Orden", pTipoOrden)
