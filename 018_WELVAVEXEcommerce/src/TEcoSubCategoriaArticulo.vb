@@ -199,7 +199,7 @@ Public Class TEcoSubCategoriaArticulo
                 For Each oRow As DataRow In oT.Data.Rows
                     Dim col_sub As New TRegEcoSubCategoriaArticulo
                     col_sub.SubCategoria_Id = oRow.Item("Id")
-                    col_sub.Nombre = oRow.Item("Nombre")
+                    col_sub.Nombre = IIf(Not IsDBNull(oRow.Item("Nombre")), oRow.Item("Nombre"), "")
                     Lista_SubCats.Add(col_sub)
                 Next
             Else
@@ -339,7 +339,7 @@ Public Class TEcoSubCategoriaArticulo
             End If
 
             oT.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
-            oT.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue("''"))
+            oT.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
             oT.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             ' Only articles whose visibility is one of these two codes are counted.
             oT.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.Incluido, New TConjunto("'CB', 'BU'"))
