@@ -147,7 +147,11 @@ Public Class TEcoSucursal
                     If Not _Table.Execute Then
                         Throw New Exception(_Table.MSG_Error)
                     End If
+                Else
+                    Throw New Exception(objArticuloxSucursal.MSG_Error)
                 End If
+            Else
+                Throw New Exception(objParametro.MSG_Error)
             End If
 
 
@@ -435,11 +439,11 @@ Public Class TEcoSucursal
         Try
             Dim _Table As New TUpdate(_Transaccion.Conexion)
             _Table.Clear()
-            _Table.SetValue("Sucursal_Estado", New TValue("I"))
+            _Table.SetValue("Suc_Estado", New TValue("I"))
             _Table.Table = "Eco_Sucursal"
 
             _Table.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
-            _Table.Where(New TField("Sucursal_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            _Table.Where(New TField("Suc_Estado"), OperadoresFiltros.Igual, New TValue("A"))
 
             If Not _Table.Execute Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, _Table.MSG_Error, "Sucursal_InsertaLDCOM")
