@@ -261,7 +261,7 @@ Public Class TEcoTipoTarjeta
                         _EcoTipoTarjeta.Tipo_Id = CInt(Row("Tipo_Id"))
                         _EcoTipoTarjeta.Nombre = CStr(Row("Tipo_Nombre"))
                         _EcoTipoTarjeta.CodigoSeguridad_Descripcion = CStr(Row("Tipo_CodigoSeguridad_Descripcion"))
-                        _EcoTipoTarjeta.CodigoSeguridad_Imagen = CStr(Row("Tipo_CodigoSeguridad_Imagen"))
+                        _EcoTipoTarjeta.CodigoSeguridad_Imagen = CStr(IIf(Not IsDBNull(Row("Tipo_CodigoSeguridad_Imagen")), Row("Tipo_CodigoSeguridad_Imagen"), ""))
                         _Lista.Add(_EcoTipoTarjeta)
                     Next
                 Else
@@ -285,7 +285,7 @@ Public Class TEcoTipoTarjeta
         With _Data.Tables(0).Rows(0)
             _Cols.Emp_Id = CInt(.Item("Emp_Id"))
             _Cols.Tipo_Id = CInt(.Item("Tipo_Id"))
-            _Cols.Nombre = CStr(.Item("Tipo_Nombre"))
+            _Cols.Nombre = CStr(IIf(Not IsDBNull(.Item("Tipo_Nombre")), .Item("Tipo_Nombre"), ""))
             _Cols.Tarjeta_Id = CInt(.Item("Tarjeta_Id"))
             _Cols.Estado = CStr(.Item("Tipo_Estado"))
             _Cols.CodigoSeguridad_Descripcion = CStr(.Item("Tipo_CodigoSeguridad_Descripcion"))
