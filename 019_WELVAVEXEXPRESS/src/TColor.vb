@@ -122,6 +122,9 @@ Public Class TColor
                     _MsgError = oSQL.MSG_Error
                 End If
                 Return False
+            Else
+                Save_Msg(Me, loSelect.MSG_Error, "Remove")
+                _MsgError = loSelect.MSG_Error
             End If
             loSelect = Nothing
         Catch ex As Exception
