@@ -278,7 +278,7 @@ Public Class TExpAnalisisTiemposPorOrdenPAR
                                                                                                         .Estimado_Cambio = q("Estimado_Cambio"),
                                                                                                         .Diferencia = q("Diferencia"),
                                                                                                         .Retraso = q("Retraso"), .Estado = q("Estado"), .EstimadoTS = TimeSpan.FromSeconds((CDate(q("Estimado")) - fs).TotalSeconds), .DiferenciaTS = TimeSpan.FromSeconds((CDate(q("Diferencia")) - fs).TotalSeconds), .DuroTS = TimeSpan.FromSeconds((CDate(q("Duro")) - fs).TotalSeconds),
-                                                                                                        .EntroTS = TimeSpan.FromSeconds((CDate(q("Entro")) - fs).TotalSeconds), .SalioTS = TimeSpan.FromSeconds((CDate(q("Entro")) - CDate(q("Salio"))).TotalSeconds)}).ToList
+                                                                                                        .EntroTS = TimeSpan.FromSeconds((CDate(q("Entro")) - fs).TotalSeconds), .SalioTS = TimeSpan.FromSeconds((CDate(q("Salio")) - fs).TotalSeconds)}).ToList
                     Else
                         linst = New List(Of TRegExp_Analisis_Tiempos_Por_Orden_PAR)
                     End If
@@ -323,7 +323,7 @@ Public Class TExpAnalisisTiemposPorOrdenPAR
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
-            Return True
+            Return False
         End Try
     End Function
 
