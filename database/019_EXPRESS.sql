@@ -393,7 +393,8 @@ GO
 CREATE TABLE Exp_Estatus (
     Estatus_Nombre varchar(255) NULL,
     Emp_Id int NULL,
-    Estatus_Id varchar(255) NULL
+    Estatus_Id varchar(255) NULL,
+    Estatus_Fec_Actualizacion datetime NULL
 )
 GO
 CREATE TABLE Exp_Orden_Historico (

@@ -90,9 +90,9 @@ Public Class TExpEstatus
         ' is read.
         Dim Row As DataRow = _Data.Tables(0).Rows(0)
         _Cols.Emp_Id = Row("Emp_Id")
-        _Cols.Estatus_Id = Row("Color_Id")
-        _Cols.Nombre = Row("Color_Nombre")
-        _Cols.Fec_Actualizacion = Row("Color_Fec_Actualizacion")
+        _Cols.Estatus_Id = Row("Estatus_Id")
+        _Cols.Nombre = Row("Estatus_Nombre")
+        _Cols.Fec_Actualizacion = Row("Estatus_Fec_Actualizacion")
 
         Row = Nothing
 
