@@ -305,8 +305,12 @@ Partial Public Class TExpOrden
 
                     ' The warehouse is looked up by the line's own Suc_Id, which may differ from
                     ' the header's billing branch.
+                    Bodega_Facturacion_Id = 0
                     If Param.ObtieneParametroSucursal(CInt(Row("Emp_Id")), CInt(Row("Suc_Id")), "Bodega_Facturacion") Then
                         Bodega_Facturacion_Id = CInt(Param.MSG_Error)
+                    End If
+                    If Bodega_Facturacion_Id = 0 Then
+                        Throw New Exception("No se ha definido la bodega de facturación")
                     End If
 
                     ' One commitment queue entry is written per detail line, for that line's
