@@ -227,7 +227,7 @@ Partial Public Class TExpOrden
 
                             End With
                         End If
-                        Return True
+                        Continue For
                     Else
                         ' A failed update is logged through Save_Msg and reported without the
                         ' "Ubicacion " prefix. Exceptions get that prefix instead.
