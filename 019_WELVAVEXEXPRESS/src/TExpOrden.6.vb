@@ -248,10 +248,10 @@ Partial Public Class TExpOrden
                     Servicio_Impuesto("Emp_Id") = _Cols.Emp_Id
                     Servicio_Impuesto("CC_Id") = _Cols.CallCenter_Id
                     Servicio_Impuesto("Orden_Id") = _Orden_Id
-                    Servicio_Impuesto("Servicio_Id") = 1
+                    Servicio_Impuesto("Servicio_Id") = Servicio_Id
                     Servicio_Impuesto("Impuesto_Id") = 0
-                    Servicio_Impuesto("Porc") = Prec_Envio
-                    Servicio_Impuesto("Monto") = Prec_Envio
+                    Servicio_Impuesto("Porc") = Impuesto_Porcentaje
+                    Servicio_Impuesto("Monto") = Prec_Envio - Servicio_Monto
                     _Servicio_Impuesto.Rows.Add(Servicio_Impuesto)
 
                     ' Only the first order carries the shipping charge; service rows for later
