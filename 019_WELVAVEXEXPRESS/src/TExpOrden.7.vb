@@ -134,9 +134,12 @@ Partial Public Class TExpOrden
 
         If Sin_Suc_Id Then
 
-            ' This needs at least one line with a supplying store. If every line had Suc_id 0,
-            ' Distribucion is empty and this throws. Unassigned items go to the billing store of
-            ' the first line.
+            ' This needs at least one line with a supplying store; if every line had Suc_id 0,
+            ' no billing store is found. Unassigned items go to the billing store of the first line.
+            If Distribucion.Rows.Count = 0 Then
+                Throw New Exception("No se encontró una sucursal facturadora para el pedido.")
+            End If
+
             Dim Suc_Factura_Id As Integer = Distribucion.Rows(0)("Suc_Factura")
 
             For Each Detalle In Detalle_Facturacion.Select("Suc_id = 0")
