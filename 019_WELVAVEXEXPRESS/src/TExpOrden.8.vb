@@ -96,6 +96,8 @@ Partial Public Class TExpOrden
                 SubTotalMovimiento = 0
                 PrecioTotalMovimiento = 0
                 Suc_Id_Movimiento = 0
+                Bodega_Inventario_Load = 0
+                Bodega_Facturacion = 0
 
                 ' Groups are keyed by selling branch only, so the invoicing branch is read from
                 ' the group's first row. When pNumeroOrdenes has no entry for it, TryGetValue
@@ -372,12 +374,12 @@ Public Class TExp_Cola_Respaldo_Orden
         _Cols.Initialize()
         Row = _Data.Tables(0).Rows(0)
 
-        _Cols.Id = IIf(_Data.Tables(0).Columns.Contains("Cola_Id"), Row("Cola_Id"), 0)
-        _Cols.Emp_Id = IIf(_Data.Tables(0).Columns.Contains("Emp_Id"), Row("Emp_Id"), 0)
-        _Cols.CC_Id = IIf(_Data.Tables(0).Columns.Contains("CC_Id"), Row("CC_Id"), 0)
-        _Cols.Orden_Id = IIf(_Data.Tables(0).Columns.Contains("Orden_Id"), Row("Orden_Id"), 0)
-        _Cols.Usuario_Id = IIf(_Data.Tables(0).Columns.Contains("Usuario_Id"), Row("Usuario_Id"), 0)
-        _Cols.Fec_Inclusion = IIf(_Data.Tables(0).Columns.Contains("Cola_Fec_Inclusion"), Row("Cola_Fec_Inclusion"), "1900/01/01")
+        _Cols.Id = If(_Data.Tables(0).Columns.Contains("Cola_Id"), Row("Cola_Id"), 0)
+        _Cols.Emp_Id = If(_Data.Tables(0).Columns.Contains("Emp_Id"), Row("Emp_Id"), 0)
+        _Cols.CC_Id = If(_Data.Tables(0).Columns.Contains("CC_Id"), Row("CC_Id"), 0)
+        _Cols.Orden_Id = If(_Data.Tables(0).Columns.Contains("Orden_Id"), Row("Orden_Id"), 0)
+        _Cols.Usuario_Id = If(_Data.Tables(0).Columns.Contains("Usuario_Id"), Row("Usuario_Id"), 0)
+        _Cols.Fec_Inclusion = If(_Data.Tables(0).Columns.Contains("Cola_Fec_Inclusion"), Row("Cola_Fec_Inclusion"), "1900/01/01")
 
         Row = Nothing
 
