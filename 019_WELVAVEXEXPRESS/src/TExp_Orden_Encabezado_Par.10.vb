@@ -105,10 +105,10 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
             q.Where(New TField("E", "Orden_Id"), OperadoresFiltros.Igual, New TConjunto(CStr(_Cols.Orden_Id)))
             ' Stock and shelf positions come only from the warehouse stored as parameter
-            ' 'Bodega_Facturacion' for branch Suc_Factura, so each article yields one stock row
+            ' 'Bodega_Facturacion' for the branch of each row, so each article yields one stock row
             ' for that warehouse.
             q.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TField(String.Concat("(select Convert(Smallint,Isnull(Parametro_Valor,0)) Bodega_Id from dbo.Parametro_Sucursal With(Nolock)",
-                                                                                                               " where emp_id= ", _Cols.Emp_Id.ToString(), " And suc_id = ", _Cols.Suc_Factura.ToString(),
+                                                                                                               " where emp_id= ", _Cols.Emp_Id.ToString(), " And suc_id = E.Suc_Id",
                                                                                                                " And parametro_nombre = 'Bodega_Facturacion')")))
 
             q.OrdenBy("E", "Suc_Id", TipoOrden.Ascendente)
