@@ -217,10 +217,10 @@ Partial Public Class TExp_Orden_Encabezado_Par
                         Tiempo_Cambio_Ruta2 = TimeSpan.FromSeconds((Tiempo_Cambio_Ruta.Maximo - Fec_Ini_2).TotalSeconds)
 
 
-                        ' DateDiff subtracts Fec_Act from the activation date, so an order
-                        ' activated 10 minutes ago gives -600. CDate throws on a null activation
+                        ' DateDiff subtracts the activation date from Fec_Act, so an order
+                        ' activated 10 minutes ago gives 600. CDate throws on a null activation
                         ' date.
-                        Dim Tiempo_Trancurrido As Double = DateDiff(DateInterval.Second, Fec_Act, CDate(Row("Orden_Fec_Activar")))
+                        Dim Tiempo_Trancurrido As Double = DateDiff(DateInterval.Second, CDate(Row("Orden_Fec_Activar")), Fec_Act)
 
                         'Registro
 
