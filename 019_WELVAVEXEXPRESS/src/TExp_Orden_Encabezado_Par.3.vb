@@ -111,7 +111,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
                         ' This is a logical delete. The header row stays, marked "B" with the
                         ' deletion time and user.
-                        Borrar_Orden(_Cols.Emp_Id, R.CC_Id, R.Orden_Id, pUsuario)
+                        If Not Borrar_Orden(_Cols.Emp_Id, R.CC_Id, R.Orden_Id, pUsuario) Then Throw New Exception(_MsgError)
                     Else
                         Throw New Exception("No se puede eliminar está orden el estado en que se encuentra no lo permite")
                     End If
@@ -202,8 +202,8 @@ Partial Public Class TExp_Orden_Encabezado_Par
                     If .RowCount > 0 Then
                         Lista = New List(Of TRegExp_Orden_Encabezado_Par)
                         For Each C As DataRow In .Data.Rows
-                            ' Emp_Id is filled from _Cols, not from the row read.
-                            Lista.Add(New TRegExp_Orden_Encabezado_Par With {.Emp_Id = _Cols.Emp_Id,
+                            ' Emp_Id is filled from the row read.
+                            Lista.Add(New TRegExp_Orden_Encabezado_Par With {.Emp_Id = C("Emp_Id"),
                                 .CC_Id = C("CC_Id"),
                                 .Orden_Id = C("Orden_Id"),
                                 .Estatus_id = C("Estatus_id"),
