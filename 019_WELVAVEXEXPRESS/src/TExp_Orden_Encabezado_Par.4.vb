@@ -134,10 +134,12 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
                                     For Each lDetSub As TRegExp_Suborden_Detalle_Par In lListaDetSub
                                         ' The warehouse is looked up for each detail line's own
-                                        ' branch. If the lookup fails, the previous value stays in
-                                        ' lBodega.
+                                        ' branch. If the lookup fails, the deletion stops with an
+                                        ' error.
                                         If lParamSuc.ObtieneParametroSucursal(_Cols.Emp_Id, lDetSub.Suc_Id, "Bodega_Facturacion") Then
                                             lBodega = CInt(lParamSuc.MSG_Error)
+                                        Else
+                                            Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", lDetSub.Suc_Id))
                                         End If
 
                                         With lColTmp.Col
