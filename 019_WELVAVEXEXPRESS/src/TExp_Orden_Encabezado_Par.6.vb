@@ -145,11 +145,11 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
                     For Each ra As DataRow In ord.Data.Rows
 
-                        ' Imagen_Path, Mov_Estado and Mov_Id come from left joins and fall back to
+                        ' Imagen_Path, Mov_Estado, Mov_Id and Zona_Descripcion come from left joins and fall back to
                         ' "" or 0 when there is no match. Any other DBNull column throws in its
                         ' conversion, and the Catch below then returns Nothing. Detalle_FacturarBk
                         ' starts out equal to Detalle_Facturar.
-                        Listar_Ordenes_A_Pantalla.Add(New WELVAVEX.AccesoTablas.TRegExpOrdenes_A_Pantalla With {.Imagen_Path = IIf(IsDBNull(ra("Imagen_Path")), "", ra("Imagen_Path")), .Suc_Id = CShort(ra("Suc_Id")), .Suc_Nombre = CStr(ra("Suc_Nombre")), .Orden_Fin_Registro = CDate(ra("Orden_Fin_Registro")), .Orden_Observaciones = CStr(ra("Orden_Observaciones")), .Zona_Descripcion = CStr(ra("Zona_Descripcion")),
+                        Listar_Ordenes_A_Pantalla.Add(New WELVAVEX.AccesoTablas.TRegExpOrdenes_A_Pantalla With {.Imagen_Path = IIf(IsDBNull(ra("Imagen_Path")), "", ra("Imagen_Path")), .Suc_Id = CShort(ra("Suc_Id")), .Suc_Nombre = CStr(ra("Suc_Nombre")), .Orden_Fin_Registro = CDate(ra("Orden_Fin_Registro")), .Orden_Observaciones = CStr(ra("Orden_Observaciones")), .Zona_Descripcion = IIf(IsDBNull(ra("Zona_Descripcion")), "", ra("Zona_Descripcion")),
                                                         .Sucursal_Factura = CShort(ra("Orden_Suc_Factura")), .Detalle_Facturar = CDec(ra("Detalle_Facturar")), .Articulo_Id = CStr(ra("Articulo_Id")), .Articulo_Nombre = CStr(ra("Articulo_Nombre")), .Estatus_Id = CStr(ra("Estatus_Id")), .Suborden_Mov_Bodega = CShort(ra("Suborden_Mov_Bodega")),
                                                         .Suborden_Mov_Id = CInt(ra("Suborden_Mov_Id")), .Nivel1_Nombre = CStr(ra("Orden_Nivel1_Nombre")), .Nivel2_Nombre = CStr(ra("Orden_Nivel2_Nombre")), .Nivel3_Nombre = CStr(ra("Orden_Nivel3_Nombre")), .Nivel4_Nombre = CStr(ra("Orden_Nivel4_Nombre")), .Ubicacion_Barrio = CStr(ra("Orden_Ubicacion_Referencia")), .Ubicacion_Senas = CStr(ra("Orden_Ubicacion_Direccion")),
                                                         .Ubicacion_Id = CStr(ra("Ubicacion_Id")), .Ubicacion_Num_Localidad = CStr(ra("Orden_Ubicacion_Num_Localidad")), .Ubicacion_Nombre = CStr(ra("Orden_Ubicacion_Nombre")), .Ubicacion_Lado = CStr(ra("Orden_Ubicacion_Lado")),
