@@ -103,8 +103,8 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
                         ' The fields are declared with Key, so the objects compare by value. A
                         ' null Imagen_Path becomes "". A null quantity, price or total makes
                         ' Convert throw into the Catch, so one such row makes the whole call
-                        ' return Nothing. Convert.ToInt32 rounds a fractional price to the nearest
-                        ' whole number, ties to even, so 12.5 becomes 12.
+                        ' return Nothing. The price is read as Double, so a fractional price such
+                        ' as 12.5 is kept as is.
                         R.Add(New With {
                               Key .Suc_Id = row("Suc_Id"),
                               Key .Suc_Nombre = row("Suc_Nombre"),
@@ -112,7 +112,7 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
                               Key .Imagen_Path = IIf(IsDBNull(row("Imagen_Path")), "", row("Imagen_Path")),
                               Key .Articulo_Nombre = row("Articulo_Nombre"),
                               Key .Detalle_Facturar = Convert.ToInt32(row("Detalle_Facturar")),
-                              Key .Precio_Unitario = Convert.ToInt32(row("Detalle_Precio_Unit")),
+                              Key .Precio_Unitario = Convert.ToDouble(row("Detalle_Precio_Unit")),
                               Key .Total = Convert.ToDouble(row("Total"))
                               })
                     Next
