@@ -150,7 +150,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             qy.Where(New TField("A", "CC_ID"), OperadoresFiltros.igual, New TValue(_Cols.CC_Id))
             ' Only express-delivery ("EX") orders that are not marked as settled are listed.
             qy.Where(New TField("A", "Orden_Tipo_Entrega"), OperadoresFiltros.igual, New TValue("EX"))
-            qy.Where(New TField("A", "Orden_Liquidada"), OperadoresFiltros.diferente, New TValue(1))
+            qy.Where(New TField("", "ISNULL(A.Orden_Liquidada, 0)"), OperadoresFiltros.diferente, New TValue(1))
 
             ' A branch of 0 or less lists orders from every branch.
             If pSucursal > 0 Then qy.Where(New TField("B", "Suc_ID"), OperadoresFiltros.igual, New TValue(pSucursal))
