@@ -122,6 +122,8 @@ Partial Public Class TExp_Orden_Encabezado_Par
                                 .Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(callCenterId))
                                 .Where(New TField("Repartidor_Id"), OperadoresFiltros.Igual, New TValue(repartidorId))
                                 If Not .Execute Then
+                                    MENSAJES.Save_Msg(Me, oUpdate3.MSG_Error, "AR_Repartidor_En_Ruta")
+                                    _MsgError = oUpdate3.MSG_Error
                                     Return False
                                 End If
                             End With
