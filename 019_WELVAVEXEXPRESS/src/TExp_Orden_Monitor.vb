@@ -154,9 +154,9 @@ Public Class TExp_Orden_Monitor
 
             Dim mQuery As New TQuery(_Transaccion.Conexion)
             Call mQuery.Selected(New TField("T", "Orden_Grupo"))
-            Call mQuery.Selected(New TField("T", "Orden_Tipo_Entrega"))
-            Call mQuery.Selected(New TField("T", "Ubicacion_Id"))
-            Call mQuery.Selected(New TField("T", "Cliente_Nombre"))
+            Call mQuery.Selected(New TMin(New TField("T", "Orden_Tipo_Entrega"), "Orden_Tipo_Entrega"))
+            Call mQuery.Selected(New TMin(New TField("T", "Ubicacion_Id"), "Ubicacion_Id"))
+            Call mQuery.Selected(New TMin(New TField("T", "Cliente_Nombre"), "Cliente_Nombre"))
             Call mQuery.Selected(New TSum(New TField("T", "Items"), "Items"))
             ' Totals are summed only at this second level, across the orders of one group. A sale
             ' split into orders of 100 and 50 reports 150.
@@ -165,7 +165,7 @@ Public Class TExp_Orden_Monitor
             Call mQuery.Selected(New TMin(New TField("T", "Fecha_Activar"), "Fecha_Activar"))
             Call mQuery.Selected(New TMin(New TField("T", "Fecha_Ruta"), "Fecha_Ruta"))
             Call mQuery.Selected(New TMax(New TField("T", "Fecha_Terminada"), "Fecha_Terminada"))
-            Call mQuery.Selected(New TField("T", "Orden_Num_SubOrdenes"))
+            Call mQuery.Selected(New TMax(New TField("T", "Orden_Num_SubOrdenes"), "Orden_Num_SubOrdenes"))
             Call mQuery.Selected(New TField("T", "Orden_Ecommerce"))
             Call mQuery.Selected(New TField("T", "Eco_Venta_Id"))
             ' Taking the minimum state code means a grouped sale shows its least advanced order.
@@ -176,10 +176,6 @@ Public Class TExp_Orden_Monitor
 
             Call mQuery.From(New TFrom(mGrupo, "T"))
             Call mQuery.GroupBy("T", "Orden_Grupo")
-            Call mQuery.GroupBy("T", "Orden_Tipo_Entrega")
-            Call mQuery.GroupBy("T", "Ubicacion_Id")
-            Call mQuery.GroupBy("T", "Cliente_Nombre")
-            Call mQuery.GroupBy("T", "Orden_Num_SubOrdenes")
             Call mQuery.GroupBy("T", "Orden_Ecommerce")
             Call mQuery.GroupBy("T", "Eco_Venta_Id")
             Dim mOpcion As Integer
