@@ -89,10 +89,9 @@ Public Class TExp_Orden_Monitor_Articulo
             _Join_Sup.Where(New TField("AR", "Emp_Id"), OperadoresFiltros.opEqual, New TField("SD", "Emp_Id"))
             _Join_Sup.Where(New TField("AR", "Articulo_Id"), OperadoresFiltros.opEqual, New TField("SD", "Articulo_Id"))
 
-            ' This is an inner join, so items whose article has no image row with
-            ' Imagen_Principal = 1 are dropped, even though the joins before it are left
-            ' joins.
-            Dim _Join_Sup_Img As New TJoin(TTipoJoin.InnerJoin, "Articulo_Imagenes", "AI", True)
+            ' This is a left join, like the joins before it, so items whose article has no
+            ' image row with Imagen_Principal = 1 are kept with an empty image path.
+            Dim _Join_Sup_Img As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "AI", True)
             _Join_Sup_Img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.opEqual, New TField("AR", "Emp_Id"))
             _Join_Sup_Img.Where(New TField("AI", "Articulo_Id"), OperadoresFiltros.opEqual, New TField("AR", "Articulo_Id"))
             _Join_Sup_Img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.opEqual, New TValue(1))
