@@ -126,11 +126,12 @@ Public Class TExp_Orden_Monitor_Conteo
             ' 0 only when Tiempo_Medio is negative.
             Dim _Case As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(1), "A_Tiempo")
             _Case.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(0))
-            ' Mid time is 1 only when Tiempo_Restante is not negative and Tiempo_Medio is
-            ' exactly 0.
-            Dim _Case_Tiempo_Medio As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(1), "Tiempo_Medio")
+            ' Mid time is 1 only when Tiempo_Restante is positive and Tiempo_Medio is
+            ' negative.
+            Dim _Case_Tiempo_Medio As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(0), "Tiempo_Medio")
             _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(0))
-            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.opNoEqual, New TValue(0), New TValue(0))
+            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(0), New TValue(0))
+            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(1))
 
             ' Late is 1 when Tiempo_Restante is 0 or less.
             Dim _Case_Retrasada As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(1), "Retrasadas")
