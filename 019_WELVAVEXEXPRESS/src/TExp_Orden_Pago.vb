@@ -69,6 +69,8 @@ Public Class TExp_Orden_Pago
             Qry.Selected(New TField("A", "Pago_Fecha_Vencimiento"))
             Qry.Selected(New TField("A", "Pago_Cupon_Automatico"))
 
+            Qry.From(New TFrom("Exp_Orden_Pago", "A", True))
+
             ' Every key is filtered by equality, so each of the five must be set. A default zero
             ' matches only rows that store zero.
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
