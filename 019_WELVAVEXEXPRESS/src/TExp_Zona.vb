@@ -111,6 +111,10 @@ Public Class TExp_Zona : Inherits TManagerTable
                     _MsgError = "No se puede eliminar la zona hasta eliminar las sucursales"
                     Return False
                 End If
+            Else
+                Save_Msg(Me, _query.MSG_Error, "Remove")
+                _MsgError = _query.MSG_Error
+                Return False
             End If
             Dim _Del As New TDelete(_Transaccion.Conexion)
             With _Del
@@ -265,8 +269,8 @@ Public Class TExp_Zona : Inherits TManagerTable
                 Return _Query.Data.Rows(0).Item("Maximo") + 1
             End If
         End If
-        ' If the query cannot open, 1 is returned as well.
-        Return 1
+        ' If the query cannot open, the error is raised to the caller.
+        Throw New Exception(_Query.MSG_Error)
     End Function
 
 End Class
