@@ -108,8 +108,11 @@ Public Class TRepartidor
             Dim Oquery As New TDelete(_Transaccion.Conexion)
 
             ' Deletion only goes ahead when Repartidor_En_Orden returns False. That function also
-            ' returns False when its own query fails, so this check does not catch query errors.
-            If Repartidor_En_Orden() = False Then
+            ' returns False when its own query fails, so _MsgError is checked to stop on query errors.
+            _MsgError = ""
+            Dim EnOrden As Boolean = Repartidor_En_Orden()
+            If Not String.IsNullOrEmpty(_MsgError) Then Return (False)
+            If EnOrden = False Then
 
                 Oquery.Table = "Exp_Repartidor"
 
@@ -485,7 +488,7 @@ Public Class TRepartidor
     ''' <summary>
     ''' Next key is the highest Repartidor_Id within this company and call center, plus one. For
     ''' example, a highest of 7 gives 8. With no rows, MAX is DBNull and the result is 1. A failed
-    ''' query also returns 1, so a failure looks the same as an empty center.
+    ''' query throws an exception carrying the query error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim Oquery As New TQuery(_Transaccion.Conexion)
@@ -496,7 +499,7 @@ Public Class TRepartidor
 
         If Oquery.Open Then
             If IsDBNull(Oquery.Data.Rows(0).Item("Maximo")) Then Return (1) Else Return (Oquery.Data.Rows(0).Item("Maximo") + 1)
-        Else : Return (1)
+        Else : Throw New Exception(Oquery.MSG_Error)
         End If
     End Function
 
