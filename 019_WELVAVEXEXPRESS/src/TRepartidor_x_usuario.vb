@@ -28,12 +28,19 @@ Public Class TRepartidor_x_usuario
     ''' </summary>
     Public Overrides Function Insert() As Boolean
         Try
-            If Existe_RepartidorAsignado() = False Then
+            _MsgError = ""
+            Dim Asignado As Boolean = Existe_RepartidorAsignado()
+            If Not String.IsNullOrEmpty(_MsgError) Then
+                Return False
+            End If
+            If Asignado = False Then
 
                 Dim Query As New TInsert(_Transaccion.Conexion)
                 ' Deletes every row for this user, company and cost centre before inserting, so
                 ' the user is left with only the new driver there.
-                Me.Remove()
+                If Not Me.Remove() Then
+                    Return False
+                End If
                 Query.Table = "Repartidor_x_Usuario"
                 Query.Into("Usuario_Id", New TValue(_Cols.Usuario_Id))
                 Query.Into("Emp_id", New TValue(_Cols.Emp_id))
