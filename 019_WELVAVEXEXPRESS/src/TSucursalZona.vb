@@ -54,7 +54,8 @@ Public Class TSucursalZona
         Try
             Dim Upd As New TUpdate(_Transaccion.Conexion)
             Upd.Table = "Exp_Sucursal_x_Zona"
-            ' The four key columns pick the row. Only the update time is written.
+            ' The four key columns pick the row. The order and the update time are written.
+            Upd.SetValue("Suc_Zona_Orden", New TValue(_Cols.Zona_Orden))
             Upd.SetValue("Suc_Zona_Fec_Actualizacion", New TValue(Now))
             Upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             Upd.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
@@ -214,7 +215,10 @@ Public Class TSucursalZona
                     ' False.
                     DirSalvar.Col.Zona_Orden = CType(fila("Suc_Zona_Orden"), Long)
 
-                    DirSalvar.Insert()
+                    If Not DirSalvar.Insert() Then
+                        _MsgError = DirSalvar._MsgError
+                        Return False
+                    End If
                 Next
                 Return True
             Else
@@ -295,7 +299,9 @@ Public Class TSucursalZona
             If oq.Open Then
                 If oq.RowCount > 0 Then
                     For Each fila As DataRow In oq.Data.Rows
-                        lSucursales_Activas.Add(New TRegSucursalZona With {.Suc_id = fila("Suc_Id"), .Suc_Nombre = fila("Suc_Nombre"), .Cadena = fila("Cadena_Id")})
+                        If Not IsDBNull(fila("Suc_Id")) Then
+                            lSucursales_Activas.Add(New TRegSucursalZona With {.Suc_id = fila("Suc_Id"), .Suc_Nombre = fila("Suc_Nombre"), .Cadena = fila("Cadena_Id")})
+                        End If
                     Next
                 End If
             Else
