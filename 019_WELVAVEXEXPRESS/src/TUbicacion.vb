@@ -33,8 +33,8 @@ Public Class TUbicacion
       Dim Ocmd As New TInsert(_Transaccion.Conexion)
       Ocmd.Table = "Exp_Ubicacion"
       ' The id is assigned before the insert is built, so after a successful Insert the new id
-      ' remains in Col. GetNext_Identity returns 1 when its query finds no maximum or fails to
-      ' open.
+      ' remains in Col. GetNext_Identity returns 1 when its query finds no maximum and throws
+      ' when it fails to open.
       _Cols.Ubicacion_Id = CStr(GetNext_Identity())
       Ocmd.Into("Emp_Id", New TValue(_Cols.Emp_id))
       Ocmd.Into("Ubicacion_Id", New TValue(_Cols.Ubicacion_Id))
@@ -218,7 +218,7 @@ Public Class TUbicacion
       Dim Ocmd As New TQuery(_Transaccion.Conexion)
       Ocmd.Selected(New TField("A", "Ubicacion_Id", "Id"))
       Ocmd.Selected(New TField("A", "Ubicacion_Nombre", "Nombre"))
-      Ocmd.From(New TFrom("Ubicacion", "A", True))
+      Ocmd.From(New TFrom("Exp_Ubicacion", "A", True))
 
       Ocmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
       ' Any other filter type adds no extra condition and lists every location of the company.
@@ -267,13 +267,13 @@ Public Class TUbicacion
       _Cols.Nivel3_Id = CInt(.Item("Nivel3_Id"))
       _Cols.Nivel4_Id = CInt(.Item("Nivel4_Id"))
       _Cols.Ubicacion_Barrio = CStr(.Item("Ubicacion_Barrio"))
-      _Cols.Color_Id = CInt(IIf(Not IsDBNull(.Item("Color_Id")), .Item("Color_Id"), ""))
+      _Cols.Color_Id = CInt(IIf(Not IsDBNull(.Item("Color_Id")), .Item("Color_Id"), 0))
       _Cols.Ubicacion_Lado = CStr(IIf(Not IsDBNull(.Item("Ubicacion_Lado")), .Item("Ubicacion_Lado"), ""))
       _Cols.Ubicacion_Senas = CStr(IIf(Not IsDBNull(.Item("Ubicacion_Senas")), .Item("Ubicacion_Senas"), ""))
-      _Cols.CC_Id = CInt(IIf(Not IsDBNull(.Item("CC_Id")), .Item("CC_Id"), ""))
-      _Cols.Zona_Id = CInt(IIf(Not IsDBNull(.Item("Zona_Id")), .Item("Zona_Id"), ""))
+      _Cols.CC_Id = CInt(IIf(Not IsDBNull(.Item("CC_Id")), .Item("CC_Id"), 0))
+      _Cols.Zona_Id = CInt(IIf(Not IsDBNull(.Item("Zona_Id")), .Item("Zona_Id"), 0))
       _Cols.Ubicacion_Observaciones = CStr(IIf(Not IsDBNull(.Item("Ubicacion_Observaciones")), .Item("Ubicacion_Observaciones"), ""))
-      _Cols.Ubicacion_Ultima_Orden = CDate(IIf(Not IsDBNull(.Item("Ubicacion_Ultima_Orden")), .Item("Ubicacion_Ultima_Orden"), ""))
+      _Cols.Ubicacion_Ultima_Orden = CDate(IIf(Not IsDBNull(.Item("Ubicacion_Ultima_Orden")), .Item("Ubicacion_Ultima_Orden"), "1900-01-01"))
       _Cols.Ubicacion_Ultimo_CI = CStr(IIf(Not IsDBNull(.Item("Ubicacion_Ultimo_CI")), .Item("Ubicacion_Ultimo_CI"), ""))
       _Cols.Ubicacion_Ultimo_RFC = CStr(IIf(Not IsDBNull(.Item("Ubicacion_Ultimo_RFC")), .Item("Ubicacion_Ultimo_RFC"), ""))
       _Cols.Longitud = CDbl(.Item("Longitud"))
@@ -283,13 +283,14 @@ Public Class TUbicacion
   End Sub
   Protected Overrides Function GetNext_Identity() As Long
     Dim Ocmd As New TQuery(_Transaccion.Conexion)
-    Ocmd.Selected(New TMax(New TField("A", "Ubicacion_id"), "Maximo"))
-    Ocmd.From(New TFrom("Ubicacion", "A", True))
+    ' Orders also store non-numeric ids (e.g. "EC0000000000733"), so only numeric ids count.
+    Ocmd.Selected(New TField("", "max(CAST(A.Ubicacion_Id AS BIGINT))", "Maximo"))
+    Ocmd.From(New TFrom("Exp_Ubicacion", "A", True))
     Ocmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-    Ocmd.Where(New TField("Ubicacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ubicacion_Id))
+    Ocmd.Where(New TField("", "isnumeric(A.Ubicacion_Id)"), OperadoresFiltros.Igual, New TValue(1))
     If Ocmd.Open Then
-      ' MAX over zero matching rows yields a single row with DBNull. That case, and a failed Open,
-      ' both start numbering at 1.
+      ' MAX over zero matching rows yields a single row with DBNull. That case starts numbering
+      ' at 1.
       If (IsDBNull(Ocmd.Data.Rows(0).Item("Maximo"))) Then
         Return CLng(1)
       Else
@@ -298,7 +299,7 @@ Public Class TUbicacion
         Return CLng(Ocmd.Data.Rows(0).Item("Maximo") + 1)
       End If
     Else
-      Return CLng(1)
+      Throw New Exception(Ocmd.MSG_Error)
     End If
   End Function
 End Class
