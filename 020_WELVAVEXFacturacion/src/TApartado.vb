@@ -190,9 +190,13 @@ Public Class TApartado
             ' The row must have a stored Apartado_Fec_Actualizacion strictly earlier than
             ' Fecha_Act. Example: stored 10:00 and Fecha_Act 10:05 updates; stored 10:05 or later
             ' affects 0 rows. Anular stamps Now into this column, so a Modify carrying an earlier
-            ' Fecha_Act leaves a cancelled layaway untouched. The row is picked by Factura_Id
-            ' together with this date guard.
+            ' Fecha_Act leaves a cancelled layaway untouched. The row is picked by the full key in
+            ' _Cols together with this date guard.
             oQuery.Where(New TField("Apartado_Fec_Actualizacion"), OperadoresFiltros.MENOR, New TValue(_Cols.Fecha_Act))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
             oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
 
 
@@ -686,6 +690,7 @@ Public Class TApartado
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "Anular")
                 _MsgError = oQuery.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             Else
                 _Transaccion.Commit()
@@ -725,13 +730,14 @@ Public Class TApartado
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "Anular")
                 _MsgError = oQuery.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             Else
 
                 '------------------------------------------------------------------------------
                 '---- Devolver las series
                 '------------------------------------------------------------------------------
-                If Not DevolverSeries() Then Return False
+                If Not DevolverSeries() Then Throw New Exception(_MsgError)
 
                 '------------------------------------------------------------------------------
                 '---- Movimiento de Inventario
@@ -1010,6 +1016,7 @@ Public Class TApartado
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "EstadoImpreso_Apartado")
                 _MsgError = oQuery.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             Else
                 _Transaccion.Commit()
@@ -1856,7 +1863,7 @@ Public Class TApartado
 
             oRowDet("Emp_Id") = RegFactura.Emp_Id
             oRowDet("Suc_Id") = RegFactura.Suc_Id
-            oRowDet("Bodega_Id") = _RegCaja.Bodega_Factura
+            oRowDet("Bodega_Id") = _RegCaja.Bodega_Apartado
 
             oRowDet("Mov_Id") = 0
 
