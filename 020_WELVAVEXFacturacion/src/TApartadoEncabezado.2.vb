@@ -102,6 +102,8 @@ Partial Public Class TApartadoEncabezado
                     _RegFactura.FP_NotaCredito = Cons.Data.Rows(0).Item("Recibo_FP_NotaCredito")
                     _RegFactura.FP_Cupon = Cons.Data.Rows(0).Item("Recibo_FP_Cupon")
                     _RegFactura.Redondeo = Cons.Data.Rows(0).Item("Recibo_Redondeo")
+                Else
+                    ReImprimir_Recibo = False
                 End If
             End If
 
@@ -143,6 +145,7 @@ Partial Public Class TApartadoEncabezado
         Catch ex As Exception
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            ReImprimir_Recibo = False
         End Try
     End Function
 
