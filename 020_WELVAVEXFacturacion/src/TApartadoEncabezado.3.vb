@@ -98,6 +98,7 @@ Partial Public Class TApartadoEncabezado
             If Not Up.Execute Then
                 Save_Msg(Me, Up.MSG_Error, "Anular")
                 _MsgError = Up.MSG_Error
+                If pTransaccion Then _Transaccion.RollBack()
                 Return False
             End If
 
@@ -136,10 +137,12 @@ Partial Public Class TApartadoEncabezado
             If Not Up.Execute Then
                 Save_Msg(Me, Up.MSG_Error, "Anular")
                 _MsgError = Up.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
 
             If Not DevolverSeries() Then
+                _Transaccion.RollBack()
                 Return False
             End If
 
