@@ -67,12 +67,12 @@ Partial Public Class TApartadoEncabezado
             _Cols.Caja_Id = .Item("Caja_Id")
             _Cols.Factura_Id = .Item("Factura_Id")
             _Cols.Cliente_Id = .Item("Cliente_Id")
-            _Cols.Fecha = CDate(IIf(Not IsDBNull(.Item("Apdo_Fecha")), .Item("Apdo_Fecha"), ""))
-            _Cols.Vencimiento = CDate(IIf(Not IsDBNull(.Item("Apdo_Vencimiento")), .Item("Apdo_Vencimiento"), ""))
+            _Cols.Fecha = CDate(IIf(Not IsDBNull(.Item("Apdo_Fecha")), .Item("Apdo_Fecha"), Nothing))
+            _Cols.Vencimiento = CDate(IIf(Not IsDBNull(.Item("Apdo_Vencimiento")), .Item("Apdo_Vencimiento"), Nothing))
             _Cols.Estado = CStr(IIf(Not IsDBNull(.Item("Apdo_Estado")), .Item("Apdo_Estado"), ""))
-            _Cols.Total = CDbl(IIf(Not IsDBNull(.Item("Apdo_Total")), .Item("Apdo_Total"), ""))
-            _Cols.Saldo = CDbl(IIf(Not IsDBNull(.Item("Apdo_Saldo")), .Item("Apdo_Saldo"), ""))
-            _Cols.Cancelado = CDbl(IIf(Not IsDBNull(.Item("Apdo_Cancelado")), .Item("Apdo_Cancelado"), ""))
+            _Cols.Total = CDbl(IIf(Not IsDBNull(.Item("Apdo_Total")), .Item("Apdo_Total"), 0))
+            _Cols.Saldo = CDbl(IIf(Not IsDBNull(.Item("Apdo_Saldo")), .Item("Apdo_Saldo"), 0))
+            _Cols.Cancelado = CDbl(IIf(Not IsDBNull(.Item("Apdo_Cancelado")), .Item("Apdo_Cancelado"), 0))
 
             _Cols.Usuario_id = .Item("Usuario_Id")
             _Cols.Vendedor_id = .Item("Vendedor_Id")    'id empleado que lo vendió
