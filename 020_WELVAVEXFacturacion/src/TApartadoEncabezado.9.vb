@@ -196,7 +196,7 @@ Partial Public Class TApartadoEncabezado
 
             drDetalle_Fila("Emp_Id") = RegFactura.Emp_Id
             drDetalle_Fila("Suc_Id") = RegFactura.Suc_Id
-            drDetalle_Fila("Bodega_Id") = _RegCaja.Bodega_Factura
+            drDetalle_Fila("Bodega_Id") = _RegCaja.Bodega_Apartado
             drDetalle_Fila("Mov_Id") = 0
             drDetalle_Fila("Detalle_Id") = Linea
             drDetalle_Fila("Articulo_Id") = drDetalle("Articulo_Id")
@@ -230,7 +230,7 @@ Partial Public Class TApartadoEncabezado
             End If
 
             drDetalle_Fila("Detalle_Precio_Unitario") = drDetalle("Detalle_Precio_Unitario")
-            drDetalle_Fila("Detalle_SubTotal") = drDetalle("Detalle_Cantidad") * drDetalle("Detalle_Costo_Unitario")
+            drDetalle_Fila("Detalle_SubTotal") = drDetalle("Detalle_Cantidad") * drDetalle_Fila("Detalle_Costo_Unitario")
             drDetalle_Fila("Detalle_Costo_Unitario_Ant") = 0
             drDetalle_Fila("Detalle_Costo_Bruto_Anterior") = 0
             drDetalle_Fila("Detalle_Estado") = "RE"
