@@ -120,7 +120,11 @@ Partial Public Class TApartadoEncabezado
             ' Optimistic concurrency check: the update only hits the row if it has not been
             ' updated after the Fecha_Act value loaded into _Cols. If another process updated it
             ' in between, no row matches.
-            Mods.Where(New TField("Apartado_Fec_Actualizacion"), OperadoresFiltros.MayorIgual, New TValue(_Cols.Fecha_Act))
+            Mods.Where(New TField("Apartado_Fec_Actualizacion"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha_Act))
+            Mods.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Mods.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.Apartado))
+            Mods.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Mods.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
             Mods.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             If Mods.Execute Then
                 ' A successful statement that touches zero rows is treated as a failure. This
