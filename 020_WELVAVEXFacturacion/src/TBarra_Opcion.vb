@@ -181,7 +181,7 @@ Public Class TBarra_Opcion
 
             sql.OrdenBy("A", "Barra", TipoOrden.Ascendente)
             ' FX is ordered as a number once "F" is removed, so "F2" (2) comes before "F10" (10).
-            ' The other listings order FX by its stored value.
+            ' The pre-sale listings order FX by its stored value.
             sql.OrdenBy(New TConvertToInt(New TReplace(New TField("A", "FX"), "F", "")), TipoOrden.Ascendente)
 
 
@@ -231,7 +231,7 @@ Public Class TBarra_Opcion
             sql.Where(New TField("A", "Bo_Padre"), OperadoresFiltros.Igual, New TValue(pNombre))
 
             sql.OrdenBy("A", "Barra", TipoOrden.Ascendente)
-            sql.OrdenBy("A", "FX", TipoOrden.Ascendente)
+            sql.OrdenBy(New TConvertToInt(New TReplace(New TField("A", "FX"), "F", "")), TipoOrden.Ascendente)
 
 
             If sql.Open Then
@@ -300,7 +300,7 @@ Public Class TBarra_Opcion
     End Function
     ''' <summary>
     ''' Swaps FX between pNombre and its neighbour under parent pPadre, using the row order from
-    ''' ListaDependencia (Barra, then FX as stored). "Subir" swaps with the row just before it,
+    ''' ListaDependencia (Barra, then FX as a number). "Subir" swaps with the row just before it,
     ''' "Bajar" with the row just after. If pNombre is not found, is already at that end, or pAccion
     ''' is neither word, nothing is written and the call still returns True. False means a swap
     ''' failed, with the reason in _MsgError.
@@ -310,7 +310,9 @@ Public Class TBarra_Opcion
             Dim row_anterior As DataRow = Nothing
             Dim row_siguiente As DataRow = Nothing
 
-            ListaDependencia(pPadre)
+            If Not ListaDependencia(pPadre) Then
+                Return False
+            End If
 
             With _Data
                 Select Case pAccion
@@ -664,7 +666,7 @@ Public Class TBarra_Opcion
     Public Function Actualizar_Posiciones_Barra_Preventa(pDatos As List(Of TRegBarra_Opcion)) As Boolean
         Try
             _Transaccion.BeginTransaction()
-            If Not IsNothing(_Data) Then
+            If Not IsNothing(pDatos) Then
                 Dim sql As New TUpdate(_Transaccion.Conexion)
                 For Each reg As TRegBarra_Opcion In pDatos
                     sql.Table = "pv_preventa_barra_opcion"
