@@ -104,8 +104,8 @@ Public Class TBonificacion
         End Try
     End Function
     ''' <summary>
-    ''' Detail rows are deleted before the header inside one transaction. Any failure throws into
-    ''' the Catch, which rolls both deletes back.
+    ''' Detail rows and client links are deleted before the header inside one transaction. Any
+    ''' failure throws into the Catch, which rolls all the deletes back.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Dim MDelete As TDelete
@@ -118,6 +118,11 @@ Public Class TBonificacion
             ' Eliminar_Detalle only sets _MsgError and does not log. Rethrowing it here lets the
             ' Catch log it and roll back.
             If Not Op Then Throw New Exception(_MsgError)
+            MDelete = New TDelete(Me._Transaccion.Conexion)
+            MDelete.Table = "PV_Bonificacion_Cliente"
+            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
+            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            If Not MDelete.Execute Then Throw New Exception(MDelete.MSG_Error)
             MDelete = New TDelete(Me._Transaccion.Conexion)
             MDelete.Table = "PV_Bonificacion_Encabezado"
             MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
