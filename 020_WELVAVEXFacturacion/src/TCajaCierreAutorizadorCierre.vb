@@ -93,7 +93,7 @@ Public Class TCajaCierreAutorizadorCierre
 
                 .SetValue("Cierre_Estado", New TValue(_Cols.Estado))
                 .SetValue("Cierre_Codigo_Respuesta", New TValue(_Cols.Codigo_Respuesta))
-                .SetValue("Cierre_Descripcion_Respuesta", New TValue(_Cols.Descripcion_Respuesta))
+                .SetValue("Cierre_Descripcion_Respuesta", New TValue(Mid(_Cols.Descripcion_Respuesta.Trim, 1, 255)))
                 .SetValue("Cierre_Autorizacion", New TValue(Mid(_Cols.Autorizacion, 1, 6)))
                 .SetValue("Cierre_Ventas_Cantidad", New TValue(_Cols.Cantidad_Ventas))
                 .SetValue("Cierre_Ventas_Total", New TValue(_Cols.Monto_Ventas))
@@ -163,9 +163,7 @@ Public Class TCajaCierreAutorizadorCierre
             mQuery.Where(New TField("Cierre_Id"), OperadoresFiltros.Igual, New TValue(pData.Cierre_Id))
             mQuery.Where(New TField("Autorizador_Id"), OperadoresFiltros.Igual, New TValue(pData.Autorizador_Id))
             mQuery.Where(New TField("Operacion_Id"), OperadoresFiltros.Igual, New TValue(pData.Operacion_Id))
-            ' The existence check matches the six key columns used by Insert and Modify, plus
-            ' Detalle_Id.
-            mQuery.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(pData.Detalle_id))
+            ' The existence check matches the six key columns used by Insert and Modify.
 
             ' The result is True only when Open succeeds and at least one row matches. A
             ' failed Open or an exception leaves it False.
@@ -178,6 +176,8 @@ Public Class TCajaCierreAutorizadorCierre
             End If
 
         Catch e As Exception
+            Save_Msg(Me, e.Message, e.Source)
+            _MsgError = e.Message
             Autorizador_Cierre_Verifica_Sinc = False
         End Try
 
