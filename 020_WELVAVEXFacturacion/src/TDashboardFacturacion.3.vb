@@ -84,6 +84,7 @@ Partial Public Class TDashboardFacturacion
             Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
             Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
 
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
             Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
             Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
             Lsql.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
@@ -168,10 +169,10 @@ Partial Public Class TDashboardFacturacion
 
             Lsql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
             Lsql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Distinto, New TValue(0))
-            ' Today's invoices, from today through tomorrow. Both bounds are inclusive and are
+            ' Today's invoices, from today up to, but not including, tomorrow. Both bounds are
             ' passed as yyyyMMdd strings.
             Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(Format(FechaHoy, "yyyyMMdd")))
-            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor_Igual, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
+            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
 
             Dim LsumE2 As New TSum(New TField("A", "Factura_Exento_Bruto"), "Exento")
             Dim LsumG2 As New TSum(New TField("A", "Factura_Gravado_Bruto"), "Gravado")
@@ -235,7 +236,7 @@ Partial Public Class TDashboardFacturacion
             ' Tickets are filtered on a column named Factura_Fecha, the same as invoices, with the
             ' same today-to-tomorrow range.
             Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(Format(FechaHoy, "yyyyMMdd")))
-            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor_Igual, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
+            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
             Lsql3.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
             Lsql3.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Distinto, New TValue(0))
 
@@ -275,7 +276,7 @@ Partial Public Class TDashboardFacturacion
             ' loop's results directly.
             If Lunion.Open Then
                 ' This recomputes the elapsed days from Periodo instead of reading the column set
-                ' in the loop above, and it does not apply the working-days cap.
+                ' in the loop above, and applies the same working-days cap.
                 Lista = (From DataRow In Lunion.Data.Rows
                     Select New TRegMetasDashboard With {
                         .Emp_Id = DataRow("Emp_Id"),
@@ -296,7 +297,7 @@ Partial Public Class TDashboardFacturacion
                         .Impuesto = DataRow("Impuesto"),
                         .Meta_Monto = DataRow("Meta_Monto"),
                         .Meta_Dias_Habiles = DataRow("Meta_Dias_Habiles"),
-                        .Meta_Dias_Transacurridos = IIf(DataRow("Periodo") = Now.Year.ToString & Format(Now.Month, "00"), Now.Day, CDate(DataRow("Periodo").ToString.Substring(0, 4) & "-" & DataRow("Periodo").ToString.Substring(4, 2) & "-01").AddMonths(1).AddDays(-1).Day),
+                        .Meta_Dias_Transacurridos = Math.Min(CInt(IIf(DataRow("Periodo") = Now.Year.ToString & Format(Now.Month, "00"), Now.Day, CDate(DataRow("Periodo").ToString.Substring(0, 4) & "-" & DataRow("Periodo").ToString.Substring(4, 2) & "-01").AddMonths(1).AddDays(-1).Day)), CInt(DataRow("Meta_Dias_Habiles"))),
                         .FechaGeneracion = Now
                     }).ToList
             Else
