@@ -98,6 +98,7 @@ Partial Public Class TDashboardFacturacion
             Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             Sql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
             Sql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
+            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             Sql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
             Sql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
             Sql.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
@@ -180,9 +181,9 @@ Partial Public Class TDashboardFacturacion
             Sql1.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
             Sql1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
             Sql1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
-            ' The two bounds keep invoices strictly after today's midnight and strictly before
+            ' The two bounds keep invoices from today's midnight inclusive and strictly before
             ' tomorrow's.
-            Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor, New TValue(Format(Hoy, "yyyyMMdd")))
+            Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(Hoy, "yyyyMMdd")))
             Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
 
 
@@ -248,7 +249,7 @@ Partial Public Class TDashboardFacturacion
             Sql2.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Sql2.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             Sql2.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
-            Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor, New TValue(Format(Hoy, "yyyyMMdd")))
+            Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(Hoy, "yyyyMMdd")))
             Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
             Sql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
             Sql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
