@@ -59,9 +59,9 @@ Partial Public Class TDashboardFacturacion
             Sql.Selected(New TField("E", "Nivel1_Nombre"))
             Sql.Selected(New TField("F", "Nivel2_Nombre"))
             Sql.Selected(New TField("G", "Nivel3_Nombre"))
-            ' Takes the stored daily customer count. In the other two queries the same position
+            ' Sums the stored daily customer counts. In the other two queries the same position
             ' holds a count of document rows.
-            Sql.Selected(New TField("A", "Estadistica_Clientes", "Cantidad_Clientes"))
+            Sql.Selected(New TSum(New TField("A", "Estadistica_Clientes"), "Cantidad_Clientes"))
             Sql.Selected(Exento)
             Sql.Selected(Gravado)
             Sql.Selected(Descuento)
@@ -93,6 +93,7 @@ Partial Public Class TDashboardFacturacion
             Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             Sql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
             Sql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
+            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             Sql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
             Sql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
             Sql.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
@@ -242,7 +243,7 @@ Partial Public Class TDashboardFacturacion
             Sql_Promedio_Ticket.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Mayor, New TValue(0))
             Sql_Promedio_Ticket.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            Sql.Where(New TField("H", "Monto_Ticket_Promedio"), OperadoresFiltros.Mayor, New TValue(0))
+            Sql_Promedio_Ticket.Where(New TField("H", "Monto_Ticket_Promedio"), OperadoresFiltros.Mayor, New TValue(0))
             ' Order of addition sets the union order: statistics, then invoices, then tickets.
             ' Rows for the same branch and month may appear once per source.
             Sql_Union.AddSql(Sql)
