@@ -254,6 +254,7 @@ Partial Public Class TDevolucion
                     Or (_Query.Data.Rows(0)("Factura_Origen") = Factura_Origen_PickUp) Then
 
                     If Detalle_Devuelto_Completo(_Row) Then
+                        _Query2.Clear()
                         _Query2.Selected(New WELVAVEX.AccesoDatos.TField("CC_Id"))
                         _Query2.Selected(New WELVAVEX.AccesoDatos.TField("Orden_Id"))
                         _Query2.From(New WELVAVEX.AccesoDatos.TFrom("Exp_Factura_Express", True))
