@@ -231,7 +231,7 @@ Partial Public Class TDevolucion
                 ' sale are not kept.
                 _RegFactura.Detalle = New DataSet
                 _RegFactura.Detalle.Tables.Add(Table.Data)
-
+                Return True
             Else
                 Metodos.Save_Msg(Me, Table.MSG_Error, "Consultar_Detalle")
                 _MsgError = Table.MSG_Error
