@@ -202,15 +202,17 @@ Partial Public Class TDevolucion
                 If .Open Then
                     _RegFactura.Servicios = .Data
                 Else
-                    ' A failed query leaves Servicios as Nothing, yet the method still returns
-                    ' True. Only an exception gives False, and that case is not logged.
+                    ' A failed query leaves Servicios as Nothing and is thrown so that the
+                    ' Catch below logs it and turns it into a False result.
                     _RegFactura.Servicios = Nothing
+                    Throw New System.Exception("Carga_Servicios_Reimpresion: " & .MSG_Error)
                 End If
                 Return True
             End With
         Catch ex As Exception
+            Call Metodos.Save_Msg(Me, ex.Message, ex.Source)
 
-
+            _MsgError = ex.Message
             Return False
         End Try
 
