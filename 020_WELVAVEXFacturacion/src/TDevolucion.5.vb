@@ -244,10 +244,11 @@ Partial Public Class TDevolucion
                 End If
             End If
         Catch ex As Exception
-            ' Any exception is logged and its message stored in _MsgError. Ok is left at whatever
-            ' value it held when the exception was raised.
+            ' Any exception is logged and its message stored in _MsgError. Ok is set to False so
+            ' an incomplete record is not reported as loaded.
             Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Ok = False
         End Try
 
         Return Ok
