@@ -132,11 +132,11 @@ Partial Public Class TDevolucion : Inherits WELVAVEX.AccesoTablas.TManagerTable
                         ColaInventario.Col.Articulo_id = dr("Articulo_Id")
                         ColaInventario.Col.Operacion = TTipo_Operacion.DevolucionIngresoExistencia
                         If dr("Factura_Id") = -1 Then
-                            ' The quantity is negated after CInt, which rounds to a whole number:
-                            ' 2.5 gives -2, while the first entry keeps 2.5.
-                            ColaInventario.Col.Cantidad = CInt(dr("Cantidad_Dev")) * -1
+                            ' The quantity is negated and keeps its fraction:
+                            ' 2.5 gives -2.5, as the first entry keeps 2.5.
+                            ColaInventario.Col.Cantidad = CDec(dr("Cantidad_Dev")) * -1
                         Else
-                            ColaInventario.Col.Cantidad = CInt(dr("Cantidad")) * -1
+                            ColaInventario.Col.Cantidad = CDec(dr("Cantidad")) * -1
                         End If
                         ColaInventario.Col.Documento_Tipo = TipoFactura
                         ColaInventario.Col.Documento_id = _Dev_Id
