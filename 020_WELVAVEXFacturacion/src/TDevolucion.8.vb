@@ -244,8 +244,7 @@ Partial Public Class TDevolucion
             vSubDoc.Col.Emp_Id = vRegEncabezado("Emp_Id")
             vSubDoc.Col.Doc_Id = _TipoDoc_Id
             vSubDoc.Col.SubDoc_Id = vRegEncabezado("SubDoc_id")
-            ' If the subdocument is not found, no Return is reached and the function yields
-            ' False, the Boolean default, with _MsgError unchanged.
+            ' If the subdocument is not found, the function sets _MsgError and returns False.
             If vSubDoc.ListKey = True Then
                 ' _ParamSuc and _RegCaja are filled here and read by Crear_Tablas_Movimiento,
                 ' so this loading has to stay ahead of it.
@@ -299,6 +298,9 @@ Partial Public Class TDevolucion
                     Case Else
                         Return True
                 End Select
+            Else
+                _MsgError = "Subdocumento no encontrado"
+                Return False
             End If
 
 
