@@ -715,20 +715,21 @@ Public Class TDevolucionApartado
 
             Next
             ' With synchronization on, the original layaway is cancelled here as well. Its
-            ' type and number come from the Devolucion row, but its company, branch and
-            ' register come from _Cols, the return's own keys. A failed cancellation only
-            ' records its message; the method still returns True and the insert goes on.
+            ' type, branch, register and number come from the Devolucion row, and its
+            ' company from _Cols. A failed cancellation records its message and the method
+            ' returns False.
             If Sincronizacion Then
 
                 Dim ApartadoEnc As New WELVAVEX.Facturacion.TApartadoEncabezado(Me._Transaccion.Conexion)
                 ApartadoEnc.Col.Emp_Id = _Cols.Emp_Id
                 ApartadoEnc.Col.TipoDoc_id = _Registro.Item("TipoDoc_Factura")
-                ApartadoEnc.Col.Suc_Id = _Cols.Suc_Id
-                ApartadoEnc.Col.Caja_Id = _Cols.Caja_Id
+                ApartadoEnc.Col.Suc_Id = _Registro.Item("Suc_Factura")
+                ApartadoEnc.Col.Caja_Id = _Registro.Item("Caja_Factura")
                 ApartadoEnc.Col.Factura_Id = _Registro.Item("Factura_Id")
 
                 If Not ApartadoEnc.Anulacion(False) Then
                     _MsgError = ApartadoEnc.MSG_Error
+                    Return False
                 End If
             End If
             Return True
@@ -1217,7 +1218,7 @@ Public Class TDevolucionApartado
 
     ''' <summary>
     ''' Queues the return in Fas_Cola_Documento as a DEV document, marked as not yet sent.
-    ''' Doc_Id is the Factura_Id copied into _Cols from the incoming header, not _Dev_Id.
+    ''' Doc_Id is the return's number, _Dev_Id.
     ''' </summary>
     Private Function Insertar_Cola_Documento(ByVal pClasificacion As String, ByVal pBodega_Id As Integer, ByVal pSubDoc_Id As Integer) As Boolean
         Dim _Sql As New TInsert(Me._Transaccion.Conexion)
@@ -1229,7 +1230,7 @@ Public Class TDevolucionApartado
             _Sql.Into("Caja_Id", New TValue(_Cols.Caja_Id))
             _Sql.Into("Doc_Clasificacion", New TValue(pClasificacion))
             _Sql.Into("Doc_Tipo", New TValue(TipoFactura))
-            _Sql.Into("Doc_Id", New TValue(_Cols.Factura_Id))
+            _Sql.Into("Doc_Id", New TValue(_Dev_Id))
             _Sql.Into("Subdoc_Id", New TValue(pSubDoc_Id))
             _Sql.Into("Doc_Enviado", New TValue(False))
             _Sql.Into("Doc_Fecha", New TValue(_Cols.Fecha))
