@@ -29,6 +29,7 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                                                   ByVal pDrControl As DataRow) As Boolean
 
 
+        Dim TransaccionAbierta As Boolean = False
         Try
             Dim BitacoraInterface As TBitacoraInterfaz
             Dim Cols As ParamFilter
@@ -237,17 +238,19 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
 
                     pInterfazMasiva.ColsDespacho.Detalle.Tables.Add(tblDetalleDespacho)
 
-                    ' The transaction covers only the dispatch insert and the two default unit
-                    ' lookups. It is committed before the unit updates, the apply and the
-                    ' order state change, so a failure in those later steps leaves the
-                    ' dispatch inserted.
+                    ' The transaction covers the dispatch insert, the two default unit
+                    ' lookups, the unit updates, the apply and the order state change. It is
+                    ' committed before the control row is removed.
                     _Transaccion.BeginTransaction()
+                    TransaccionAbierta = True
                     If Not pInterfazMasiva.Insert_Despacho Then
                         ' A primary key violation is taken to mean this dispatch was already
-                        ' inserted for the order. The control row is then removed, success is
-                        ' logged and True is returned, so the unit, apply and state steps
-                        ' below are not run.
+                        ' inserted for the order. The transaction is rolled back, the control row
+                        ' is removed, success is logged and True is returned, so the unit, apply
+                        ' and state steps below are not run.
                         If pInterfazMasiva.MSG_Error.Contains("Violation of PRIMARY KEY") Then
+                            _Transaccion.RollBack()
+                            TransaccionAbierta = False
                             If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl, "") Then
                                 pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error, pDrControl)
                                 ' The throw goes to the Catch below, which records the message
@@ -288,19 +291,19 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                         Return False
                     End If
 
-                    _Transaccion.Commit()
-
                     If Id_Unidad > 0 Then
 
                         If Not pInterfazMasiva.Actualizar_Unidad_Despacho_Detalle(Id_Unidad, TTipo_Unidad_Medida.PresentacionComercial) Then
                             pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfazMasiva.MSG_Error,
                                                                        pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
 
                         If Not pInterfazMasiva.Actualizar_Unidad_Despacho_Encabezado(Id_Unidad, TTipo_Unidad_Medida.PresentacionComercial) Then
                             pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfazMasiva.MSG_Error,
                                                                        pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
 
@@ -311,12 +314,14 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                         If Not pInterfazMasiva.Actualizar_Unidad_Despacho_Detalle(Id_Unidad_Cama, TTipo_Unidad_Medida.UnidadControl) Then
                             pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfazMasiva.MSG_Error,
                                                                        pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
 
                         If Not pInterfazMasiva.Actualizar_Unidad_Despacho_Encabezado(Id_Unidad_Cama, TTipo_Unidad_Medida.UnidadControl) Then
                             pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfazMasiva.MSG_Error,
                                                                        pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
 
@@ -330,6 +335,7 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                     If Not pDespacho.Aplicar(0) Then
                         pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pDespacho.MSG_Error,
                                        pDrControl)
+                        _Transaccion.RollBack()
                         Return False
                     End If
 
@@ -339,8 +345,12 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                     If Not pPedido.Modificar_Estado_Pedido_Preparado(pInterfazMasiva.ColsPedido.Emp_Id, pInterfazMasiva.ColsPedido.Suc_Id, pInterfazMasiva.ColsPedido.Pedido_Id, TEstado.Preparado) Then
                         pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pPedido.MSG_Error,
                                        pDrControl)
+                        _Transaccion.RollBack()
                         Return False
                     End If
+
+                    _Transaccion.Commit()
+                    TransaccionAbierta = False
 
                     'Elimina las entregas para el pedido procesado
                     If Not pInterfaz.Remove_Control_Entrega_SELTAVEX(pDrControl,
@@ -348,7 +358,7 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
                         ' The control row is removed only after the dispatch is applied and
                         ' the order is marked prepared. A failed removal throws, so no success
                         ' entry is logged.
-                        pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError,
+                        pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(pInterfaz.MSG_Error,
                                                                    pDrControl)
                         Throw New Exception(pInterfaz.MSG_Error)
                     Else
@@ -371,6 +381,7 @@ Partial Public Class TInterfazCedi : Inherits TControlBusiness
             Verificar_Datos = 0
             Return True
         Catch ex As Exception
+            If TransaccionAbierta Then _Transaccion.RollBack()
             ' The exception message is saved and returned through _MsgError. The control row's
             ' message is not updated on this path.
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
