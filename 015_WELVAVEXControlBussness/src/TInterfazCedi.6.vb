@@ -214,6 +214,7 @@ Partial Public Class TInterfazCedi
                 If cantError = 0 Then
                     If Not DsVenta.Insert Then
                         pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(DsVenta.MSG_Error, pDrControl)
+                        Throw New Exception(DsVenta.MSG_Error)
                     Else
                         ' AcceptChanges leaves the header row Unchanged, so the "AP" state is not
                         ' reported as a pending edit when Aplicar runs.
@@ -221,6 +222,7 @@ Partial Public Class TInterfazCedi
                         drMovEnc.AcceptChanges()
                         If Not DsVenta.Aplicar() Then
                             pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(DsVenta.MSG_Error, pDrControl)
+                            Throw New Exception(DsVenta.MSG_Error)
                         End If
                     End If
 
@@ -255,6 +257,7 @@ Partial Public Class TInterfazCedi
     Private Function Proceso_Recepcion_TomaFisica_SELTAVEX(ByVal pInterfazMasiva As TCediInterfazMasiva, ByVal pInterfaz As TCediInterfaz, ByVal pDrControl As System.Data.DataRow) As Boolean
         Try
             Dim taConteo As New WELVAVEX.Inventario.TConteoProducto(_Transaccion.Conexion)
+            Dim cantError As Integer = 0
             Dim mEmpresa As Integer = pInterfazMasiva.ColsAjuste.Emp_Id
             Dim mSucursal As Integer = pInterfazMasiva.ColsAjuste.Suc_Id
             Dim mBodega As Integer = pInterfazMasiva.ColsAjuste.Bodega_Id
@@ -336,13 +339,14 @@ Partial Public Class TInterfazCedi
                     mFiltro.Bodega = mBodega
                     Dim regArticulo As WELVAVEX.AccesoTablas.TRegAXBXS = Nothing
                     regArticulo = Articulo_ListKey(mFiltro)
-                    ' Unlike the bonus adjustment process, a missing article only skips its line.
-                    ' The count is still applied with the remaining lines, and the control row is
-                    ' marked "Detalle con errores".
+                    ' A missing article skips its line and the control row is marked "Detalle con
+                    ' errores". The count is then not applied and the control row is kept for a
+                    ' later run.
                     If IsNothing(regArticulo) Then
                         _MsgError = "Hubo un error al obtener el artículo: " & dr("ID_Producto").ToString
                         pInterfaz.Modify_Mensaja_Error_Entrega_SELTAVEX(_MsgError, dr)
                         pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX("Detalle con errores", pDrControl)
+                        cantError += 1
                         Continue For
                     End If
 
@@ -370,6 +374,9 @@ Partial Public Class TInterfazCedi
                     End If
 
                 Next
+                If cantError > 0 Then
+                    Return True
+                End If
             End If
 
 
