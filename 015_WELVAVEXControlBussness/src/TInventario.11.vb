@@ -209,8 +209,7 @@ Partial Public Class TInventario
             If ValidarConexion(pConexion) Then
                 Dim vTabla As New TPedido(_Transaccion.Conexion)
 
-                ' A False result leaves vData as an empty DataSet with no tables, and
-                ' vTabla.MSG_Error is not passed on.
+                ' A False result returns an error DataSet carrying vTabla.MSG_Error.
                 If vTabla.ValidaExcelMasivo(Param, pDataTable, pTransito, pComprometido) Then
                     With vData
                         ' When validation produced an "Error" table, only the errors are returned,
@@ -231,7 +230,11 @@ Partial Public Class TInventario
                             .Tables(0).TableName = "Detalle"
                         End If
                     End With
+                Else
+                    vData = GenereDSError(vTabla.MSG_Error)
                 End If
+            Else
+                vData = GenereDSError("Conexión inválida!")
             End If
         Catch ex As Exception
             vData = GenereDSError(ex.Message)
@@ -241,8 +244,8 @@ Partial Public Class TInventario
         Return vData
     End Function
     ''' <summary>
-    ''' Returns an empty string on success, otherwise the message from Picking_Automatico or the
-    ''' exception.
+    ''' Returns an empty string on success, otherwise the message from Picking_Automatico, the
+    ''' connection check or the exception.
     ''' </summary>
     Public Function Pedido_Cedi_Picking_Automatico(ByVal pConexion As String,
                                   pEmp_Id As Integer, pCedi_Id As Integer, pUsuario_Id As Integer) As String
