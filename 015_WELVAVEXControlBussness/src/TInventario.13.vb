@@ -254,9 +254,9 @@ Partial Public Class TInventario
             If ValidarConexion(pConexion) Then
 
                 Dim Obj As New CentroDistribucion.TGuia(_Transaccion.Conexion)
+                Obj.Col = pDatos
                 Obj.Col.Emp_id = pEmp_id
                 Obj.Col.Guia_id = pGuia_id
-                Obj.Col = pDatos
                 ' The caja, user, bodega and returned-items DataSet go to Liquidar as arguments,
                 ' separate from the guide record in Obj.Col.
                 If Not Obj.Liquidar(pCaja, pUsuario_id, pBodega, dsDevoluciones) Then
@@ -279,9 +279,9 @@ Partial Public Class TInventario
             If ValidarConexion(pConexion) Then
 
                 Dim Obj As New CentroDistribucion.TGuia(_Transaccion.Conexion)
+                Obj.Col = pDatos
                 Obj.Col.Emp_id = pEmp_id
                 Obj.Col.Guia_id = pGuia_id
-                Obj.Col = pDatos
                 ' Usuario_Crea is set after Obj.Col is replaced with pDatos. This order matters:
                 ' if this line ran before the assignment, pDatos would overwrite the user id.
                 Obj.Col.Usuario_Crea = pUsuario_Id
@@ -311,9 +311,13 @@ Partial Public Class TInventario
 
                 If Obj.Imprimir Then
                     Return Obj.Data
+                Else
+                    Return GenereDSError(Obj.MSG_Error)
                 End If
 
 
+            Else
+                Return GenereDSError("Conexión inválida!")
             End If
         Catch ex As Exception
             Return GenereDSError(ex.Message)
@@ -334,9 +338,13 @@ Partial Public Class TInventario
 
                 If Obj.Lista_x_Fechas(pFecha_Inicial, pFecha_Final) Then
                     Return Obj.Data
+                Else
+                    Return GenereDSError(Obj.MSG_Error)
                 End If
 
 
+            Else
+                Return GenereDSError("Conexión inválida!")
             End If
         Catch ex As Exception
             Return GenereDSError(ex.Message)
@@ -434,7 +442,11 @@ Partial Public Class TInventario
                 Obj.Col.Boleta_Id = pBoleta_Id
                 If Obj.ListKey() Then
                     Return Obj.Data
+                Else
+                    Return GenereDSError(Obj.MSG_Error)
                 End If
+            Else
+                Return GenereDSError("Conexión inválida!")
             End If
         Catch ex As Exception
             Return GenereDSError(ex.Message)
