@@ -1052,6 +1052,8 @@ Partial Public Class TInventario
                 Else
                     vData = GenereDSError(Obj.MSG_Error)
                 End If
+            Else
+                vData = GenereDSError("Conexion invalid!")
             End If
 
         Catch ex As System.Exception
