@@ -625,7 +625,7 @@ Partial Public Class TInventario
 
     ''' <summary>
     ''' Generates a local order from a web pre-invoice for one company and branch. The return is
-    ''' whatever MSG_Error holds after Generar_Orden_Pedido_Web, or the exception text.
+    ''' whatever MSG_Error holds after Generar_Orden_Pedido_Web, "Conexión inválida!" or the exception text.
     ''' </summary>
     Public Function Genera_Orden_Local_Pedido_Web(ByVal pConexion As String,
                         ByVal pEmp_id As Integer,
