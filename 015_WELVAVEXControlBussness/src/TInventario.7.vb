@@ -611,17 +611,18 @@ Partial Public Class TInventario
     ''' Informa si hay cajas abiertas para efectos de cierre
     ''' </summary>
     Public Function OperacionCaja_CajasAbiertas(ByVal pConexion As String, pEmpID As Integer, pSucID As Integer) As Boolean
-        ' False is also returned on an invalid connection or an exception, so a False result does
-        ' not by itself prove that every register is closed.
+        ' False is also returned on an invalid connection, so a False result does not by itself
+        ' prove that every register is closed. A failed lookup or an exception returns True so
+        ' closing is held back.
         Try
             If (Me.ValidarConexion(pConexion) = True) Then
                 Dim mCaja = New WELVAVEX.Facturacion.TOperacionCaja(Me._Transaccion.Conexion)
-                Return mCaja.CajasAbiertas(pEmpID, pSucID)
+                Return mCaja.CajasAbiertas(pEmpID, pSucID) OrElse Not mCaja.Eof
             Else
                 Return False
             End If
         Catch ex As Exception
-            Return False
+            Return True
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
