@@ -153,8 +153,7 @@ Partial Public Class TInventario
     End Function
     ''' <summary>
     ''' Returns the text from ValidarDiferenciasBoletas_DetalleNotas, or "Conexion invalid!" on a
-    ''' failed connection check. Any exception also gives an empty string, so an empty result
-    ''' alone does not show which case happened.
+    ''' failed connection check. Any exception returns its message.
     ''' </summary>
     Public Function ValidarNotasProveedor_Antes_Aplicar(ByVal pConexion As String, ByVal pParam As ParamFilter) As String
         Dim Result As String = ""
@@ -167,14 +166,14 @@ Partial Public Class TInventario
                 _Datos = Obj.ObtenerFacturasBoletaLocal_Notas_Proveedor_Detalle_Notas(pParam)
                 Obj.Col.Emp_Id = pParam.Empresa
                 ' CInt throws when pParam.Id does not convert to an Int32. The Catch then
-                ' returns an empty string.
+                ' returns the exception message.
                 Obj.Col.Nota_Id = CInt(pParam.Id)
                 Result = Obj.ValidarDiferenciasBoletas_DetalleNotas(_Datos)
             Else
                 Result = "Conexion invalid!"
             End If
         Catch ex As Exception
-            Result = ""
+            Result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
         End Try
@@ -320,7 +319,7 @@ Partial Public Class TInventario
 
     ''' <summary>
     ''' True only when the connection check passes and Existe_Sin_Aplicar reports a pending
-    ''' count. Any exception gives False.
+    ''' count. A failed check or any exception gives True.
     ''' </summary>
     Public Function ConteoEntradaProductos_Existe_Sin_Aplicar(ByVal pConexion As String,
                                                               ByVal pEmp_id As Integer,
@@ -355,11 +354,11 @@ Partial Public Class TInventario
                     Conteos.Col.Conteo_Documento = ConteoTipoOrden
                 End If
 
-                cancontinuar = Conteos.Existe_Sin_Aplicar
+                cancontinuar = Conteos.Existe_Sin_Aplicar OrElse Conteos.MSG_Error <> ""
             End If
 
         Catch ex As Exception
-            cancontinuar = False
+            cancontinuar = True
         Finally
             _Transaccion.Conexion.Close()
         End Try
