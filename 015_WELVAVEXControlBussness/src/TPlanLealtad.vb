@@ -281,6 +281,7 @@ Public Class TPlanLealtad
 		Dim Msg As String = ""
 
 		Dim pDatos As New TRegSocioFrecuente
+		Try
 		If ValidarConexion(pConexion) Then
 
 			Dim SocioFrecuente As New TSocioFrecuente(_Transaccion.Conexion)
@@ -298,7 +299,9 @@ Public Class TPlanLealtad
 		Else
 			Msg = "Conexion invalid!"
 		End If
-		_Transaccion.Conexion.Close()
+		Finally
+			_Transaccion.Conexion.Close()
+		End Try
 
 		Return Msg
 	End Function
@@ -506,7 +509,7 @@ Public Class TPlanLealtad
 				Resp = Tarjeta.Mov
 			End If
 		Else
-			Resp.Mensaje = Tarjeta.MSG_Error
+			Resp.Mensaje = "Conexion Invalida"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -562,7 +565,7 @@ Public Class TPlanLealtad
 				Resp = Tarjeta.Mov
 			End If
 		Else
-			Resp.Mensaje = Tarjeta.MSG_Error
+			Resp.Mensaje = "Conexion Invalida"
 		End If
 
 		_Transaccion.Conexion.Close()
@@ -592,7 +595,7 @@ Public Class TPlanLealtad
                     Resp = Tarjeta.Mov
                End If
           Else
-               Resp.Mensaje = Tarjeta.MSG_Error
+               Resp.Mensaje = "Conexion Invalida"
           End If
 
 		_Transaccion.Conexion.Close()
@@ -622,7 +625,7 @@ Public Class TPlanLealtad
                     Resp = Tarjeta.Mov
                End If
           Else
-               Resp.Mensaje = Tarjeta.MSG_Error
+               Resp.Mensaje = "Conexion Invalida"
           End If
 
           _Transaccion.Conexion.Close()
@@ -653,7 +656,7 @@ Public Class TPlanLealtad
                     Resp = Tarjeta.Mov
                End If
           Else
-               Resp.Mensaje = Tarjeta.MSG_Error
+               Resp.Mensaje = "Conexion Invalida"
           End If
 
           _Transaccion.Conexion.Close()
