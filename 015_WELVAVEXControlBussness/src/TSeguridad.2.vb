@@ -118,9 +118,9 @@ Partial Public Class TSeguridad
                 ds = GenereDSError("Conexion invalid!")
             End If
         Catch ex As Exception
-            ' An exception here yields Nothing, not an error DataSet, so callers must handle both
-            ' shapes. The Close below sits outside the Try and still runs after the exception.
-            ds = Nothing
+            ' An exception here yields an error DataSet carrying its message, like the other error
+            ' paths. The Close below sits outside the Try and still runs after the exception.
+            ds = GenereDSError(ex.Message)
         End Try
         _Transaccion.Conexion.Close()
         Return ds
@@ -216,7 +216,7 @@ Partial Public Class TSeguridad
             If x.ListaOpcionesValidar() Then
                 pDs = x.Data
             Else
-                GenereDSError(x.MSG_Error)
+                pDs = GenereDSError(x.MSG_Error)
             End If
         Else
             pDs = GenereDSError("Conexión incorrecta")
@@ -233,7 +233,7 @@ Partial Public Class TSeguridad
             If x.ListaOpcionesValidarAcesso() Then
                 pDs = x.Data
             Else
-                GenereDSError(x.MSG_Error)
+                pDs = GenereDSError(x.MSG_Error)
             End If
         Else
             pDs = GenereDSError("Conexión incorrecta")
@@ -460,9 +460,10 @@ Partial Public Class TSeguridad
             _Transaccion.Conexion.Close()
         Catch ex As Exception
             ' A Respuesta_Id of 2 with the exception message marks a failure that happened outside
-            ' the normal response. Close is inside the Try, so this path does not reach it.
+            ' the normal response. The connection is also closed on this path.
             regCodigo.Respuesta_Id = 2
             regCodigo.Mensaje_Error = ex.Message
+            _Transaccion.Conexion.Close()
         End Try
         Return regCodigo
     End Function
@@ -480,6 +481,7 @@ Partial Public Class TSeguridad
             ' Mensaje_Error to its message.
             regValidarDF.Respuesta_Id = 2
             regValidarDF.Mensaje_Error = ex.Message
+            _Transaccion.Conexion.Close()
         End Try
         Return regValidarDF
     End Function
