@@ -414,7 +414,7 @@ Partial Public Class TExpress
                     pMsg_Error = objData.MSG_Error
                 End If
             Else
-                pMsg_Error = ""
+                pMsg_Error = "Conexion invalid!"
             End If
         Catch ex As Exception
             pMsg_Error = ex.Message
