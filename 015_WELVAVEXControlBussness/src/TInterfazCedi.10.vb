@@ -21,6 +21,7 @@ Partial Public Class TInterfazCedi
     ''' their own message.
     ''' </summary>
     Private Function Proceso_Recepcion_Pedido_SQL(ByVal pInterfazMasiva As TCediInterfazMasiva, ByVal pInterfaz As TCediInterfaz, ByVal pDrControl As DataRow) As Boolean
+        Dim TransaccionAbierta As Boolean = False
         Try
             Dim Bit As New TBitacoraInterfaz(_Transaccion.Conexion)
             Dim Productos_Existencia_Cero As Integer = 0
@@ -227,9 +228,10 @@ Partial Public Class TInterfazCedi
                     ' Inserta despacho
                     ' ------------------------------------------------------------------------------------------------------------------
                     pInterfazMasiva.ColsDespacho.Detalle.Tables.Add(Mt_Tabla_Detalle)
-                    ' The dispatch insert and both unit lookups share one transaction. Any failure
-                    ' among them rolls back the insert.
+                    ' The dispatch insert, both unit lookups, the unit updates and the apply share
+                    ' one transaction. Any failure among them rolls back the insert.
                     _Transaccion.BeginTransaction()
+                    TransaccionAbierta = True
                     If pInterfazMasiva.Insert_Despacho = False Then
                         pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
                         _Transaccion.RollBack()
@@ -255,7 +257,6 @@ Partial Public Class TInterfazCedi
                         Return False
                     End If
                     ' ----------------------------------------------------------------------------------------------------
-                    _Transaccion.Commit()
 
 
                     ' Actualiza la unidad caja del CEDI obtenida de la configuración
@@ -263,20 +264,24 @@ Partial Public Class TInterfazCedi
                     If Cantidad_Piezas > 0 Then
                         If pInterfazMasiva.Actualizar_Unidad_Despacho_Detalle(Cantidad_Piezas, TTipo_Unidad_Medida.Piezas) = False Then
                             pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
                         If pInterfazMasiva.Actualizar_Unidad_Despacho_Encabezado(Cantidad_Piezas, TTipo_Unidad_Medida.Piezas) = False Then
                             pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
                     End If
                     If Cantidad_Bultos > 0 Then
                         If pInterfazMasiva.Actualizar_Unidad_Despacho_Detalle(Cantidad_Bultos, TTipo_Unidad_Medida.Bultos) = False Then
                             pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
                         If pInterfazMasiva.Actualizar_Unidad_Despacho_Encabezado(Cantidad_Bultos, TTipo_Unidad_Medida.Bultos) = False Then
                             pInterfaz.Modify_Mensaja_Error_Control_SQL(pInterfazMasiva.MSG_Error, pDrControl)
+                            _Transaccion.RollBack()
                             Return False
                         End If
                     End If
@@ -291,8 +296,11 @@ Partial Public Class TInterfazCedi
                     ' unit-updated above.
                     If Dspho.Aplicar(0) = False Then
                         pInterfaz.Modify_Mensaja_Error_Control_SQL(Dspho.MSG_Error, pDrControl)
+                        _Transaccion.RollBack()
                         Return False
                     End If
+                    _Transaccion.Commit()
+                    TransaccionAbierta = False
                     ' ----------------------------------------------------------------------------------------------------
 
 
@@ -321,6 +329,7 @@ Partial Public Class TInterfazCedi
 
             Return True
         Catch ex As Exception
+            If TransaccionAbierta Then _Transaccion.RollBack()
             ' Exceptions are logged with Save_Msg and kept in _MsgError. The control record is not
             ' updated on this path.
             Call Save_Msg(Me, ex.Message, ex.Source)
