@@ -261,6 +261,7 @@ Partial Public Class TInterfazCedi
     Private Function Proceso_Recepcion_TomaFisica_SQL(pInterfazMasiva As TCediInterfazMasiva, pInterfaz As TCediInterfaz, pDrControl As DataRow) As Boolean
         Try
             Dim __Conteo As New TConteoProducto(_Transaccion.Conexion)
+            Dim cantError As Integer = 0
             Dim Int_EmpId As Integer = pInterfazMasiva.ColsAjuste.Emp_Id
             Dim Int_SucId As Integer = pInterfazMasiva.ColsAjuste.Suc_Id
             Dim Int_BodegaId As Integer = pInterfazMasiva.ColsAjuste.Bodega_Id
@@ -336,12 +337,13 @@ Partial Public Class TInterfazCedi
                     Dim __Libro As TRegAXBXS = Nothing
                     __Libro = Articulo_ListKey(Filtro2)
 
-                    ' An unknown article marks both its line and the control row, and the count
-                    ' goes ahead without that line.
+                    ' An unknown article marks both its line and the control row. The count is
+                    ' then not applied and the control row is kept for a later run.
                     If IsNothing(__Libro) Then
                         _MsgError = "Hubo un error al obtener el artículo: " + Dr.Item("ID_Producto").ToString
                         pInterfaz.Modify_Mensaja_Error_Entrega_SQL(_MsgError, Dr)
                         pInterfaz.Modify_Mensaja_Error_Control_SQL("Detalle con errores", pDrControl)
+                        cantError += 1
                         Continue For
                     End If
 
@@ -370,6 +372,9 @@ Partial Public Class TInterfazCedi
                         Throw New Exception(__Conteo.MSG_Error)
                     End If
                 Next
+                If cantError > 0 Then
+                    Return True
+                End If
             End If
 
             If Not __Conteo.Aplicar Then
