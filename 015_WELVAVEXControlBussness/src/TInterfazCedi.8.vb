@@ -181,10 +181,10 @@ Partial Public Class TInterfazCedi
                             End If
                         Else
                             If Not pCola.Insert_Hist Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                             If Not pCola.Remove Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                         End If
                     Case "MTR"
@@ -213,10 +213,10 @@ Partial Public Class TInterfazCedi
                             End If
                         Else
                             If Not pCola.Insert_Hist Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                             If Not pCola.Remove Then
-                                Throw New Exception(Me._MsgError)
+                                Throw New Exception(pCola.MSG_Error)
                             End If
                         End If
                     ' Other document types are neither moved to history nor removed. The empty
@@ -496,13 +496,13 @@ Partial Public Class TInterfazCedi
                         Throw New Exception(pInterfaz.MSG_Error)
                     End If
                     If Not pMov.Modificar_Estado_Interfaz("EN") Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pMov.MSG_Error)
                     End If
                     If Not pCola.Insert_Hist Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
                     If Not pCola.Remove() Then
-                        Throw New Exception(Me._MsgError)
+                        Throw New Exception(pCola.MSG_Error)
                     End If
                     .Commit()
                 End With
