@@ -179,6 +179,8 @@ Partial Public Class TInventario
                 ' both.
                 result = "Conexion invalid!"
             End If
+        Catch ex As Exception
+            result = ex.Message
         Finally
             _Transaccion.Conexion.Close()
         End Try
