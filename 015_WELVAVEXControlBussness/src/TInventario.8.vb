@@ -147,8 +147,8 @@ Partial Public Class TInventario
         Return oResult
     End Function
     ''' <summary>
-    ''' This follows the same key and the same False-on-failure rule as ConteoProductos_Existe, but
-    ''' asks Existe_Sin_Aplicar instead.
+    ''' This follows the same key as ConteoProductos_Existe, but asks Existe_Sin_Aplicar instead. A
+    ''' failed check or an exception gives True, as if a count were pending.
     ''' </summary>
     Public Function ConteoProductos_Existe_Sin_Aplicar(ByVal pConexion As String, ByVal pEmp_id As Integer, ByVal pSuc_id As Integer, ByVal pBodega_id As Integer, ByVal pTipo As Integer, ByVal pConteo_id As Integer) As Boolean
         Dim oResult As Boolean = False
@@ -162,10 +162,10 @@ Partial Public Class TInventario
                 oBMD.Col.Tipo = pTipo
                 oBMD.Col.Conteo_id = pConteo_id
 
-                oResult = oBMD.Existe_Sin_Aplicar
+                oResult = oBMD.Existe_Sin_Aplicar OrElse oBMD.MSG_Error <> ""
             End If
         Catch ex As Exception
-            oResult = False
+            oResult = True
         Finally
             Me._Transaccion.Conexion.Close()
         End Try
