@@ -467,6 +467,8 @@ Partial Public Class TInventario
                 vTabla = New WELVAVEX.Inventario.TConteoProducto(_Transaccion.Conexion)
                 vTabla.Verifica_Articulo_Hijo(pEmp_Id, pArticulo_Id)
                 vMsgError = vTabla.MSG_Error
+            Else
+                vMsgError = "Conexión inválida!"
             End If
         Catch ex As Exception
             vMsgError = ex.Message()
@@ -681,6 +683,8 @@ Partial Public Class TInventario
                 Else
                     vMSG = vConteoProductoDistribucion.MSG_Error
                 End If
+            Else
+                vMSG = "Conexión inválida!"
             End If
         Catch ex As Exception
             vMSG = ex.Message
