@@ -104,8 +104,9 @@ Public Class TEcoGastoEnvioXNivel
         Try
 
 
-            ' Emp_id is used in the filter but not selected, so Record_Load does not read it back.
+            ' Emp_id is selected so that Record_Load reads it back from the row.
             Dim oData As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
+            oData.Selected(New TField("A", "Emp_id", "Emp_Id"))
             oData.Selected(New TField("A", "Suc_id", "Suc_Id"))
             oData.Selected(New TField("A", "Nivel1_Id", "Nivel1_Id"))
             oData.Selected(New TField("A", "Nivel2_Id", "Nivel2_Id"))
@@ -315,6 +316,7 @@ Public Class TEcoGastoEnvioXNivel
 
         _Cols.Initialize()
         Row = Me._Data.Tables(0).Rows(0)
+        _Cols.Emp_Id = Row("Emp_Id")
         _Cols.Suc_Id = Row("Suc_Id")
         _Cols.Nivel1_Id = Row("Nivel1_Id")
         _Cols.Nivel2_Id = Row("Nivel2_Id")
