@@ -300,7 +300,7 @@ Public Class TEcoCategoriaArticulo
             query.From(joinArt)
 
             query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue("''"))
+            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
             ' Because this condition is in the WHERE clause, articles with no matching category
             ' row are dropped.
             query.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
