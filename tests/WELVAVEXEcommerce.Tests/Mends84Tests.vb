@@ -1,0 +1,56 @@
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.Ecommerce
+Imports Xunit
+
+''' <summary>Issue 84: faults of part 018 that a run shows.</summary>
+Public Class Mends84Tests
+
+    ''' <summary>Removing a picture by its id keeps another article's picture with the same path.</summary>
+    <Fact>
+    Public Sub ArticuloImagenes_Remove_BorraSoloLaImagenDeSuId()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vPrimera As New TEcoArticuloImagenes(Conexion())
+        vPrimera.Col = New TRegEcoArticuloImagenes With {.Emp_Id = vEmpresa, .Articulo_Id = "A1", .Imagen_Path = "comun.jpg", .Imagen_Principal = True}
+        Assert.True(vPrimera.Insert(), vPrimera.MSG_Error)
+        Dim vSegunda As New TEcoArticuloImagenes(Conexion())
+        vSegunda.Col = New TRegEcoArticuloImagenes With {.Emp_Id = vEmpresa, .Articulo_Id = "A2", .Imagen_Path = "comun.jpg", .Imagen_Principal = True}
+        Assert.True(vSegunda.Insert(), vSegunda.MSG_Error)
+
+        Assert.True(vPrimera.Remove(), vPrimera.MSG_Error)
+
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Eco_Articulo_Imagenes Where Emp_Id = @p0 And Articulo_Id = 'A1'", vEmpresa)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Eco_Articulo_Imagenes Where Emp_Id = @p0 And Articulo_Id = 'A2'", vEmpresa)))
+    End Sub
+
+    ''' <summary>A branch that no longer comes from the main system is made inactive by the next push.</summary>
+    <Fact>
+    Public Sub Sucursal_InsertaLDCOM_InactivaLaQueNoLlega()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vSucursal As New TEcoSucursal(Conexion())
+        Assert.True(vSucursal.Sucursal_InsertaLDCOM(vEmpresa, New List(Of TRegSucursal) From {
+            New TRegSucursal With {.Emp_Id = vEmpresa, .Suc_Id = 1, .Nombre = "Uno"},
+            New TRegSucursal With {.Emp_Id = vEmpresa, .Suc_Id = 2, .Nombre = "Dos"}}), vSucursal.MSG_Error)
+
+        Assert.True(vSucursal.Sucursal_InsertaLDCOM(vEmpresa, New List(Of TRegSucursal) From {
+            New TRegSucursal With {.Emp_Id = vEmpresa, .Suc_Id = 2, .Nombre = "Dos"}}), vSucursal.MSG_Error)
+
+        Assert.Equal("I", Escalar("Select Suc_Estado From Eco_Sucursal Where Emp_Id = @p0 And Suc_Id = 1", vEmpresa))
+        Assert.Equal("A", Escalar("Select Suc_Estado From Eco_Sucursal Where Emp_Id = @p0 And Suc_Id = 2", vEmpresa))
+    End Sub
+
+    ''' <summary>A shipping charge by level loaded with ListKey is deleted by Remove.</summary>
+    <Fact>
+    Public Sub GastoEnvioXNivel_ListKeyYRemove_BorraLaFila()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vNuevo As New TEcoGastoEnvioXNivel(Conexion())
+        vNuevo.Col = New TRegEcoGastoEnvioXNivel With {.Emp_Id = vEmpresa, .Suc_Id = 1, .Nivel1_Id = 1, .Nivel2_Id = 2, .Nivel3_Id = 3, .Gasto_Id = 4, .CallCenter_Id = 5, .Zona_Id = 6}
+        Assert.True(vNuevo.Insert(), vNuevo.MSG_Error)
+
+        Dim vGasto As New TEcoGastoEnvioXNivel(Conexion())
+        vGasto.Col = New TRegEcoGastoEnvioXNivel With {.Emp_Id = vEmpresa, .Suc_Id = 1, .Nivel1_Id = 1, .Nivel2_Id = 2, .Nivel3_Id = 3}
+        Assert.True(vGasto.ListKey(), vGasto.MSG_Error)
+        Assert.True(vGasto.Remove(), vGasto.MSG_Error)
+
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Eco_Gasto_Envio_X_Nivel Where Emp_Id = @p0", vEmpresa)))
+    End Sub
+End Class
