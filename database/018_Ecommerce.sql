@@ -218,7 +218,7 @@ GO
 
 -- TEcoCarrito.vb:140
 CREATE TABLE Eco_Carrito (
-    Carrito_Id int NULL,
+    Carrito_Id int IDENTITY(1,1) NOT NULL,
     Emp_Id int NULL,
     Suc_id int NULL,
     Socio_Id bigint NULL,
@@ -294,14 +294,14 @@ GO
 CREATE TABLE Eco_Gasto_Envio (
     Emp_Id smallint NULL,
     Suc_Id smallint NULL,
-    Gasto_Nombre float NULL,
+    Gasto_Nombre varchar(255) NULL,
     Usuario_Id int NULL,
     Gasto_Peso_Base_Maximo decimal(18,4) NULL,
     Gasto_Monto_Base_Maximo float NULL,
     Gasto_Monto_Peso_Extra float NULL,
     Gasto_Retiro_En_Tienda bit NULL,
     Gasto_Fec_Actualizacion datetime NULL,
-    Gasto_Id int NULL
+    Gasto_Id int IDENTITY(1,1) NOT NULL
 )
 GO
 
