@@ -542,6 +542,7 @@ Public Class TCXCFacturas
             mCmd.Selected(New TField("ID"))
             mCmd.Selected(New TField("Plazo"))
             mCmd.From(New TFrom("cxc_clientes", True))
+            mCmd.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
             mCmd.Where(New TField("Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Cliente))
 
             If mCmd.Open Then
