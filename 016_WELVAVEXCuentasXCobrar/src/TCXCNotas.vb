@@ -974,7 +974,7 @@ Public Class TCXCNotas
     ''' Looks up the customer by Empresa and Numero, and uses the first row returned.
     ''' On success Cliente is replaced by that row's ID and Vencimiento moves forward by Plazo
     ''' days; a Plazo of 30 gives a date 30 days later. Running it twice would search by the ID
-    ''' and add Plazo again. When no customer matches, it returns False without setting
+    ''' and add Plazo again. When no customer matches, it returns False with the reason in
     ''' _MsgError.
     ''' </summary>
     Private Function Obtener_Cliente_CXC() As Boolean
@@ -1001,6 +1001,7 @@ Public Class TCXCNotas
 
                 Else
 
+                    _MsgError = "Cliente no definido. " & _Cols.Cliente
                     Return False
 
                 End If
