@@ -483,22 +483,23 @@ Public Class TCXCFacturas
     Protected Overrides Function GetNext_Identity() As Long
         Dim miCmd As New TQuery(_Transaccion.Conexion)
 
-        miCmd.Selected(New TMax(New TField("A", "Numero"), "Maximo"))
+        miCmd.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Numeric), "Maximo"))
         miCmd.From(New TFrom("CxC_Facturas", "A", True))
         miCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
         miCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
+        miCmd.Where(New TField("ISNUMERIC(A.Numero)"), OperadoresFiltros.IgualQue, New TValue(1))
 
         If miCmd.Open Then
             ' MAX over no rows comes back as NULL, so the first number of an Empresa and Tipo
-            ' series is 1. Otherwise the result is the highest Numero plus one, so 41 gives 42. A
-            ' failed query also yields 1.
+            ' series is 1. Otherwise the result is the highest numeric Numero plus one, so 41
+            ' gives 42. A failed query throws with its error.
             If IsDBNull(miCmd.Data.Rows(0).Item("Maximo")) Then
                 Return 1
             Else
                 Return miCmd.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(miCmd.MSG_Error)
         End If
     End Function
 

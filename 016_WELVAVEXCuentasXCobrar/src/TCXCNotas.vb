@@ -892,7 +892,7 @@ Public Class TCXCNotas
 
     ''' <summary>
     ''' The next Numero is MAX(Numero) + 1 within the same Empresa and Tipo, so a max of 41
-    ''' gives 42. No rows (NULL) or a failed query give 1. Numero is a string, so it is cast to
+    ''' gives 42. No rows (NULL) give 1; a failed query throws. Numero is a string, so it is cast to
     ''' numeric before MAX and non-numeric values are left out.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
@@ -919,7 +919,7 @@ Public Class TCXCNotas
 
         End If
 
-        Return 1
+        Throw New Exception(Q.MSG_Error)
 
     End Function
 
