@@ -55,11 +55,10 @@ Partial Public Class TDashboardData
 
 
                 If listaRegMetas.Count >= 1 Then
-                    ' Max throws when no row belongs to the user's branches, even if Count was at
-                    ' least 1. The catch then logs the error and returns 1900-01-01.
+                    ' When no row belongs to the user's branches, 1900-01-01 is kept.
                     MaxFechaGeneacion = (From L In listaRegMetas
                                          Where userSuc.Contains(L.Suc_Id) And L.Emp_Id = pEmp_Id
-                                         Select L.FechaGeneracion).Max
+                                         Select L.FechaGeneracion).DefaultIfEmpty(MaxFechaGeneacion).Max
 
                 End If
 

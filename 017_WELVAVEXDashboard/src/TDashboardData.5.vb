@@ -72,11 +72,9 @@ Public Function Consulta_Fecha_Mermas(ByVal pEmp_Id As Integer, pRol_Id As Integ
             '---3. Validar que la fecha sea del usuario 
             nuevaLista = oDrs.Cast(Of Object) _
                                   .Select(Function(A) New TRegMermasDashboard With {.Emp_Id = A("Emp_id"), .Suc_Id = A("Suc_Id"), .FechaGeneracion = A("Merma_Fecha_Generacion")}).ToList()
-            ' This guard only checks the unfiltered rows. If none of them belong to the user's
-            ' branches, Max runs on an empty set and throws. The catch then keeps 1900-01-01
-            ' and records the message.
+            ' If none of the rows belong to the user's branches, 1900-01-01 is kept.
             If nuevaLista.Count >= 1 Then
-                Fecha = nuevaLista.Where(Function(L) lstSucIds.Contains(L.Suc_Id)).Max(Function(L) L.FechaGeneracion)
+                Fecha = nuevaLista.Where(Function(L) lstSucIds.Contains(L.Suc_Id)).Select(Function(L) L.FechaGeneracion).DefaultIfEmpty(Fecha).Max()
             End If
             '-FIN-23.03.2012----------------------------------------------------------
 

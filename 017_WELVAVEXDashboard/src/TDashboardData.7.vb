@@ -144,15 +144,13 @@ Partial Public Class TDashboardData
                               .Emp_Id = row("Emp_id"),
                               .Suc_Id = row("Suc_Id"),
                               .FechaGeneracion = row("Diario_Fecha_Generacion")}).ToList()
-                ' This check only sees the unfiltered rows. If rows exist but none belongs to an
-                ' authorized branch, Max runs on an empty sequence and throws
-                ' InvalidOperationException. The Catch then logs it and returns the 1900-01-01
-                ' value.
+                ' If rows exist but none belongs to an authorized branch, the 1900-01-01 value is
+                ' kept.
                 If Not LISTA.Count < 1 Then
                     'Filtrar Sucursales autorizadas
                     Fecha = (From L In LISTA
                              Where suc_permisos.Contains(L.Suc_Id)
-                             Select L.FechaGeneracion).Max
+                             Select L.FechaGeneracion).DefaultIfEmpty(Fecha).Max
                 End If
             End If
 

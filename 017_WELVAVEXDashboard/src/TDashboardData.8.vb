@@ -45,7 +45,7 @@ Partial Public Class TDashboardData
 
                 If listaInventarios.Count >= 1 Then
                     'SE OBTIENE LA ÚLTIMA FECHA DE GENERACIÓN
-                    maxFechaGeneracion = (From L In listaInventarios.Where(Function(L) listaAsociaciones.Contains(L.Suc_Id)) Select L.FechaGeneracion).Max
+                    maxFechaGeneracion = (From L In listaInventarios.Where(Function(L) listaAsociaciones.Contains(L.Suc_Id)) Select L.FechaGeneracion).DefaultIfEmpty(maxFechaGeneracion).Max
                 End If
             End If
 
@@ -164,7 +164,7 @@ Partial Public Class TDashboardData
 
                 If listaCompras.Count >= 1 Then
                     'Se Obtene la Última Fecha de Generación
-                    maxFechaGeneracion = (From L In listaCompras.Where(Function(L) listaAsociaciones.Contains(L.Suc_Id)) Select L.FechaGeneracion).Max
+                    maxFechaGeneracion = (From L In listaCompras.Where(Function(L) listaAsociaciones.Contains(L.Suc_Id)) Select L.FechaGeneracion).DefaultIfEmpty(maxFechaGeneracion).Max
                 End If
             End If
             Return maxFechaGeneracion

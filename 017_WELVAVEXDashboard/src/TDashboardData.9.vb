@@ -139,13 +139,12 @@ Partial Public Class TDashboardData
                                           .Suc_Id = A("Suc_Id"),
                                           .FechaGeneracion = A("Lealtad_Fecha_Generacion")}).ToList()
 
-               ' When rows exist but none belongs to the user's branches, Max gets an empty
-               ' sequence and throws. The catch then logs the message and returns the
-               ' 1900-01-01 default.
+               ' When rows exist but none belongs to the user's branches, the 1900-01-01
+               ' default is kept.
                If lista.Count >= 1 Then
                   '' Filtramos las sucursales
                   '' Consultamos la Fecha Máxima
-                  Fec_Corte = (From L In lista Where (listasuc.IndexOf(L.Suc_Id) >= 0) Select L.FechaGeneracion).Max
+                  Fec_Corte = (From L In lista Where (listasuc.IndexOf(L.Suc_Id) >= 0) Select L.FechaGeneracion).DefaultIfEmpty(Fec_Corte).Max
 
                End If
 
@@ -225,7 +224,7 @@ Partial Public Class TDashboardData
             .From(New TFrom("DSB_Excedente", "A", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(pEmp_Id))
             If .Open AndAlso .Data.Rows.Count >= 1 Then
-               Fec_Corte = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0) Select CDate(A("Excedente_Fecha_Generacion"))).Max
+               Fec_Corte = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0) Select CDate(A("Excedente_Fecha_Generacion"))).DefaultIfEmpty(Fec_Corte).Max
             End If
          End With
 

@@ -273,10 +273,9 @@ Partial Public Class TDashboardData
                 If query.Open Then
                     lstVentas = (From A In query.Data.Rows Select New TRegVentasDashboard With {.Emp_Id = A("Emp_id"), .Suc_Id = A("Suc_Id"), .FechaGeneracion = A("Venta_Fecha_Generacion")}).ToList
                     If lstVentas.Count >= 1 Then
-                        ' The filter runs after the Count check. If rows exist but none belong
-                        ' to a visible branch, Max throws on the empty sequence and the catch
-                        ' returns the 1900-01-01 default.
-                        Fecha = (From L In lstVentas Where (listSucursales.Contains(L.Suc_Id) AndAlso L.Emp_Id Like pEmp_Id) Select L.FechaGeneracion).Max
+                        ' If rows exist but none belong to a visible branch, the 1900-01-01
+                        ' default is kept.
+                        Fecha = (From L In lstVentas Where (listSucursales.Contains(L.Suc_Id) AndAlso L.Emp_Id Like pEmp_Id) Select L.FechaGeneracion).DefaultIfEmpty(Fecha).Max
                     End If
                 End If
             End If

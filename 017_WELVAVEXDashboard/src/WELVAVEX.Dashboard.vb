@@ -44,12 +44,11 @@ Partial Public Class TDashboardData
                                                             .FechaGeneracion = A.Item("VentaDiaria_Fecha_Generacion")}).ToList()
 
                 If factoring.Count >= 1 Then
-                    ' When no row belongs to a permitted branch, Max on the empty sequence throws,
-                    ' so the catch logs it and the default date is returned.
+                    ' When no row belongs to a permitted branch, the default date is kept.
                     fecha = (From L In factoring
                              Where (L.Emp_Id = pEmp_Id) And
                              listaLocalizaciones.Contains(L.Suc_Id)
-                             Select L.FechaGeneracion).Max()
+                             Select L.FechaGeneracion).DefaultIfEmpty(fecha).Max()
                 End If
 
             End If
@@ -165,12 +164,11 @@ Partial Public Class TDashboardData
                                                             .FechaGeneracion = A.Item("Ecommerce_Fecha_Generacion")}).ToList()
 
                 If factoring.Count >= 1 Then
-                    ' An empty filtered set makes Max throw, which returns the 1900-01-01 default
-                    ' through the catch.
+                    ' An empty filtered set keeps the 1900-01-01 default.
                     fecha = (From L In factoring
                              Where (L.Emp_Id = pEmp_Id) And
                              listaLocalizaciones.Contains(L.Suc_Id)
-                             Select L.FechaGeneracion).Max()
+                             Select L.FechaGeneracion).DefaultIfEmpty(fecha).Max()
                 End If
 
             End If
