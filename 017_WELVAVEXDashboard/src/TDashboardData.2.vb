@@ -90,10 +90,9 @@ Partial Public Class TDashboardData
                 ' three parts of the union.
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
-                ' The statistics window uses Now directly, so the cutoff 91 days back carries the
-                ' current time of day. The invoice and ticket queries use day-aligned bounds
-                ' instead.
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Fecha_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Now.AddDays(-91)))
+                ' The statistics window starts at midnight 91 days back, day-aligned like the
+                ' invoice and ticket queries.
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Fecha_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Now.Date.AddDays(-91)))
 
             End With
             ' This is today with the time of day removed. It is used only for the day bounds of
