@@ -256,8 +256,12 @@ Public Class TExpArticuloExistencia
         query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(pBodega_Id))
         query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
 
-        If query.Open AndAlso query.RowCount > 0 Then
-            vCantidad = CDec(query.Data.Rows(0)("Cantidad"))
+        If query.Open Then
+            If query.RowCount > 0 Then
+                vCantidad = CDec(query.Data.Rows(0)("Cantidad"))
+            End If
+        Else
+            Throw New Exception(query.MSG_Error)
         End If
 
         Return vCantidad
