@@ -48,7 +48,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                                 For Each Sub_Orden As TRegExp_Suborden_Encabezado_Par In Lista
                                     ' Each sub-order is erased before its own stock movement is
                                     ' removed, using the warehouse and movement id it carried.
-                                    .Borrar_Orden(_Cols.Emp_Id, Sub_Orden.Suc_Id, Sub_Orden.CC_ID, Sub_Orden.Orden_Id)
+                                    If Not .Borrar_Orden(_Cols.Emp_Id, Sub_Orden.Suc_Id, Sub_Orden.CC_ID, Sub_Orden.Orden_Id) Then Throw New Exception(.MSG_Error)
 
                                     ' A Mov_Id of 0 or less means the sub-order never produced a
                                     ' stock movement, so there is nothing to remove.

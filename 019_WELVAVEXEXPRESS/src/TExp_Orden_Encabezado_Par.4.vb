@@ -168,7 +168,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
                     ' Deletion runs last, after stock handling, and is keyed by _Cols rather than
                     ' the reloaded record.
-                    Borrar_Orden(_Cols.Emp_Id, _Cols.CC_Id, _Cols.Orden_Id, _Cols.Usuario_Borrado)
+                    If Not Borrar_Orden(_Cols.Emp_Id, _Cols.CC_Id, _Cols.Orden_Id, _Cols.Usuario_Borrado) Then Throw New Exception(_MsgError)
                 Else
                     Throw New Exception("No se puede eliminar está orden el estado en que se encuentra no lo permite")
                 End If
