@@ -85,8 +85,8 @@ Partial Public Class TExp_Orden_Encabezado_Par
                                         ' When the branch parameter is found, its value comes back
                                         ' in MSG_Error and is converted to Integer. A non-numeric
                                         ' value throws, and the outer Catch turns that into False.
-                                        ' When the parameter is not found, the warehouse stays 0.
-                                        If moOps.ObtieneParametroSucursal(_Cols.Emp_Id, oD.Suc_Id, "Bodega_Facturacion") Then Bodega_Facturacion = moOps.MSG_Error
+                                        ' When the parameter is not found, the deletion stops with an error.
+                                        If moOps.ObtieneParametroSucursal(_Cols.Emp_Id, oD.Suc_Id, "Bodega_Facturacion") Then Bodega_Facturacion = moOps.MSG_Error Else Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", oD.Suc_Id))
 
                                         With .Col
                                             .Emp_id = oD.Emp_Id

@@ -84,11 +84,11 @@ Partial Public Class TExp_Orden_Encabezado_Par
                                                 If lManejaExistencia And lRegOrden.Estatus_id <> "E" Then
 
                                                     ' The warehouse id comes back in MSG_Error. If the
-                                                    ' lookup fails, lBodega keeps whatever it held
-                                                    ' before: 0 at first, or the value from an earlier
-                                                    ' lookup.
+                                                    ' lookup fails, the deletion stops with an error.
                                                     If lParamSuc.ObtieneParametroSucursal(_Cols.Emp_Id, lRegOrden.Suc_Factura, "Bodega_Facturacion") Then
                                                         lBodega = CInt(lParamSuc.MSG_Error)
+                                                    Else
+                                                        Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", lRegOrden.Suc_Factura))
                                                     End If
 
                                                     Dim lColaComp As WELVAVEX.Inventario.TColaComprometido = New WELVAVEX.Inventario.TColaComprometido(_Transaccion.Conexion)
