@@ -146,8 +146,8 @@ Public Class TExp_Entrega_Repartidor
 
     ''' <summary>
     ''' Next batch number is the current maximum plus one, read on the transaction's connection. For
-    ''' example, a highest value of 41 gives 42. An empty table, or a query that fails to open,
-    ''' gives 1.
+    ''' example, a highest value of 41 gives 42. An empty table gives 1; a query that fails to
+    ''' open raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Long
         Dim _Query As New TQuery(_Transaccion.Conexion)
@@ -158,7 +158,7 @@ Public Class TExp_Entrega_Repartidor
             If IsDBNull(_Query.Data.Rows(0)("Maximo")) Then Return 1
             Return _Query.Data.Rows(0)("Maximo") + 1
         End If
-        Return 1
+        Throw New Exception(_Query.MSG_Error)
     End Function
     ''' <summary>
     ''' Copies only the first row of the first table into _Cols. It expects at least one row to be
