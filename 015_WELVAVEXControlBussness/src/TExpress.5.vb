@@ -377,10 +377,12 @@ Partial Public Class TExpress
                                     ' Solo genera el comprometido cuando sea la facturacion
                                     Dim mdao_param As New Welvavex.Parametros.TParametrosSucursal(Me._Transaccion.Conexion)
                                     Dim mBodega_Preventa As Int32 = 0
-                                    ' The warehouse stays 0 unless the branch parameter is found,
-                                    ' in which case its value is read from MSG_Error.
+                                    ' The warehouse is the branch parameter's value, read from
+                                    ' MSG_Error; a missing parameter stops the dispatch.
                                     If mdao_param.ObtieneParametroSucursal(mExpSubEnc.Emp_Id, mExpSubEnc.Suc_Id, "Bodega_Facturacion") Then
                                         mBodega_Preventa = mdao_param.MSG_Error
+                                    Else
+                                        Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", mExpSubEnc.Suc_Id))
                                     End If
                                     ' With no inventory movement, one EXF entry is queued per
                                     ' dispatch line, with no movement lookup. Repeated articles

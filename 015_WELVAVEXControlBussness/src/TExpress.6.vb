@@ -303,17 +303,21 @@ Partial Public Class TExpress
                             ' Lines at the invoicing branch are queued as "EXF", and lines at any
                             ' other branch as "EXA". The warehouse comes from the branch parameter
                             ' "Bodega_Facturacion", read from MSG_Error. A non-numeric value makes
-                            ' CInt throw, which rolls back the whole delete. If the lookup returns
-                            ' False, Bodega_id keeps its default.
+                            ' CInt throw, which rolls back the whole delete, as does a missing
+                            ' parameter.
                             If Det_Par_Comprometer.Suc_Id = Sucursal_Orden Then
                                 Rgs_Col.Documento_Tipo = "EXF"
                                 If Cls_P_S.ObtieneParametroSucursal(Det_Par_Comprometer.Emp_Id, Det_Par_Comprometer.Suc_Id, "Bodega_Facturacion") Then
                                     Rgs_Col.Bodega_id = CInt(Cls_P_S.MSG_Error)
+                                Else
+                                    Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", Det_Par_Comprometer.Suc_Id))
                                 End If
                             Else
                                 Rgs_Col.Documento_Tipo = "EXA"
                                 If Cls_P_S.ObtieneParametroSucursal(Det_Par_Comprometer.Emp_Id, Det_Par_Comprometer.Suc_Id, "Bodega_Facturacion") Then
                                     Rgs_Col.Bodega_id = CInt(Cls_P_S.MSG_Error)
+                                Else
+                                    Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", Det_Par_Comprometer.Suc_Id))
                                 End If
                             End If
                             Rgs_Col.Documento_Id = Det_Par_Comprometer.Orden_Id
@@ -337,6 +341,8 @@ Partial Public Class TExpress
                                 Rgs_Col.Documento_Tipo = "EXA"
                                 If Cls_P_S.ObtieneParametroSucursal(Det_Par_Comprometer.Emp_Id, Det_Par_Comprometer.Suc_Id, "Bodega_Facturacion") Then
                                     Rgs_Col.Bodega_id = CInt(Cls_P_S.MSG_Error)
+                                Else
+                                    Throw New Exception(String.Format("No se encontró el parámetro Bodega_Facturacion de la sucursal {0}.", Det_Par_Comprometer.Suc_Id))
                                 End If
 
                                 Rgs_Col.Documento_Id = Det_Par_Comprometer.Orden_Id
@@ -354,7 +360,7 @@ Partial Public Class TExpress
 
                     ' The order is deleted only after all stock releases are queued, so a failure
                     ' in any of them leaves the order in place.
-                    ClsExp_Orden_Encabezado_Par.Borrar_Orden(RgsExp_Orden_Encabezado_Par.Emp_Id, RgsExp_Orden_Encabezado_Par.CC_Id, RgsExp_Orden_Encabezado_Par.Orden_Id, pUsuario)
+                    If Not ClsExp_Orden_Encabezado_Par.Borrar_Orden(RgsExp_Orden_Encabezado_Par.Emp_Id, RgsExp_Orden_Encabezado_Par.CC_Id, RgsExp_Orden_Encabezado_Par.Orden_Id, pUsuario) Then Throw New Exception(ClsExp_Orden_Encabezado_Par.MSG_Error)
 
                 Else
                     Throw New Exception("No se puede eliminar esta orden el estado en que se encuentra no lo permite")
