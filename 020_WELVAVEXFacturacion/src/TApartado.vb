@@ -574,11 +574,10 @@ Public Class TApartado
                 If oQuery.Open Then
                     If oQuery.RowCount > 0 Then
 
-                        ' IIf evaluates both branches. A null column becomes "", and CDate, CDbl
-                        ' or CInt on "" throws, which lands in the Catch.
-                        _RegFactura.Vencimiento = CDate(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Vencimiento")), oQuery.Data.Rows(0)("Apdo_Vencimiento"), ""))
-                        _RegFactura.Monto_Cancelado = CDbl(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Cancelado")), oQuery.Data.Rows(0)("Apdo_Cancelado"), ""))
-                        _RegFactura.Monto_Saldo = CDbl(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Saldo")), oQuery.Data.Rows(0)("Apdo_Saldo"), ""))
+                        ' A null layaway column falls back to Nothing or 0.
+                        _RegFactura.Vencimiento = CDate(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Vencimiento")), oQuery.Data.Rows(0)("Apdo_Vencimiento"), Nothing))
+                        _RegFactura.Monto_Cancelado = CDbl(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Cancelado")), oQuery.Data.Rows(0)("Apdo_Cancelado"), 0))
+                        _RegFactura.Monto_Saldo = CDbl(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Apdo_Saldo")), oQuery.Data.Rows(0)("Apdo_Saldo"), 0))
                         _RegFactura.Recibo_Id = CInt(IIf(Not IsDBNull(oQuery.Data.Rows(0)("Recibo_Id")), oQuery.Data.Rows(0)("Recibo_Id"), ""))
 
 
@@ -1035,8 +1034,7 @@ Public Class TApartado
 
     ''' <summary>
     ''' Fills _Cols from the first row of the first table in _Data. That table must carry Usuario_Id
-    ''' and Vendedor_Id. IIf evaluates both branches, so a null Apdo_ column turns into "" and the
-    ''' conversion throws.
+    ''' and Vendedor_Id. A null Apdo_ column falls back to Nothing or 0.
     ''' </summary>
     Protected Overrides Sub Record_Load()
         ' Cargar los campos del objeto
@@ -1051,12 +1049,12 @@ Public Class TApartado
         _Cols.Caja_Id = CInt(row("Caja_Id"))
         _Cols.Factura_Id = CLng(row("Factura_Id"))
         _Cols.Cliente_Id = CInt(row("Cliente_Id"))
-        _Cols.Fecha = CDate(IIf(Not IsDBNull(row("Apdo_Fecha")), row("Apdo_Fecha"), ""))
-        _Cols.Vencimiento = CDate(IIf(Not IsDBNull(row("Apdo_Vencimiento")), row("Apdo_Vencimiento"), ""))
+        _Cols.Fecha = CDate(IIf(Not IsDBNull(row("Apdo_Fecha")), row("Apdo_Fecha"), Nothing))
+        _Cols.Vencimiento = CDate(IIf(Not IsDBNull(row("Apdo_Vencimiento")), row("Apdo_Vencimiento"), Nothing))
         _Cols.Estado = CStr(IIf(Not IsDBNull(row("Apdo_Estado")), row("Apdo_Estado"), ""))
-        _Cols.Total = CDbl(IIf(Not IsDBNull(row("Apdo_Total")), row("Apdo_Total"), ""))
-        _Cols.Saldo = CDbl(IIf(Not IsDBNull(row("Apdo_Saldo")), row("Apdo_Saldo"), ""))
-        _Cols.Cancelado = CDbl(IIf(Not IsDBNull(row("Apdo_Cancelado")), row("Apdo_Cancelado"), ""))
+        _Cols.Total = CDbl(IIf(Not IsDBNull(row("Apdo_Total")), row("Apdo_Total"), 0))
+        _Cols.Saldo = CDbl(IIf(Not IsDBNull(row("Apdo_Saldo")), row("Apdo_Saldo"), 0))
+        _Cols.Cancelado = CDbl(IIf(Not IsDBNull(row("Apdo_Cancelado")), row("Apdo_Cancelado"), 0))
 
         _Cols.Usuario_id = CInt(row("Usuario_Id"))
         _Cols.Vendedor_id = CInt(row("Vendedor_Id"))

@@ -91,7 +91,7 @@ Partial Public Class TApartadoEncabezado
                     ReImprimir_Recibo = True
                     ' The amounts and payment methods still come from the receipt row kept in
                     ' Cons. They are assigned only after the header and detail have been queried.
-                    _RegFactura.Vencimiento = IIf(IsDBNull(Cons.Data.Rows(0).Item("Apdo_Vencimiento")) = False, Cons.Data.Rows(0).Item("Apdo_Vencimiento"), "")
+                    _RegFactura.Vencimiento = IIf(IsDBNull(Cons.Data.Rows(0).Item("Apdo_Vencimiento")) = False, Cons.Data.Rows(0).Item("Apdo_Vencimiento"), Nothing)
                     _RegFactura.Monto_Cancelado = IIf(IsDBNull(Cons.Data.Rows(0).Item("Recibo_Total")) = False, Cons.Data.Rows(0).Item("Recibo_Total"), "")
                     _RegFactura.Monto_Saldo = IIf(IsDBNull(Cons.Data.Rows(0).Item("Saldo_Anterior")) = False, Cons.Data.Rows(0).Item("Saldo_Anterior"), "")
                     _RegFactura.Recibo_Id = IIf(IsDBNull(Cons.Data.Rows(0).Item("Recibo_Id")) = False, Cons.Data.Rows(0).Item("Recibo_Id"), "")

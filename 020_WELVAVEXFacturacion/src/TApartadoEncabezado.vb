@@ -384,10 +384,10 @@ Partial Public Class TApartadoEncabezado
 
                 If _Qy.Open Then
                     If _Qy.RowCount > 0 Then
-                        ' A null column falls back to an empty string instead of DBNull.
-                        _RegFactura.Vencimiento = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Vencimiento")), _Qy.Data.Rows(0)("Apdo_Vencimiento"), "")
-                        _RegFactura.Monto_Cancelado = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Cancelado")), _Qy.Data.Rows(0)("Apdo_Cancelado"), "")
-                        _RegFactura.Monto_Saldo = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Saldo")), _Qy.Data.Rows(0)("Apdo_Saldo"), "")
+                        ' A null layaway column falls back to Nothing or 0.
+                        _RegFactura.Vencimiento = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Vencimiento")), _Qy.Data.Rows(0)("Apdo_Vencimiento"), Nothing)
+                        _RegFactura.Monto_Cancelado = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Cancelado")), _Qy.Data.Rows(0)("Apdo_Cancelado"), 0)
+                        _RegFactura.Monto_Saldo = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Apdo_Saldo")), _Qy.Data.Rows(0)("Apdo_Saldo"), 0)
                         _RegFactura.Recibo_Id = IIf(Not IsDBNull(_Qy.Data.Rows(0)("Recibo_Id")), _Qy.Data.Rows(0)("Recibo_Id"), "")
                         ReImprimir = True
                     Else
