@@ -345,9 +345,7 @@ Public Class TDevolucionApartado
             DR_Detalle = _Detalle.NewRow
             DR_Detalle("Emp_Id") = RegFactura.Emp_Id
             DR_Detalle("Suc_Id") = RegFactura.Suc_Id
-            ' Lines carry the invoice warehouse while the header carries the layaway
-            ' warehouse.
-            DR_Detalle("Bodega_Id") = Me._RegCaja.Bodega_Factura
+            DR_Detalle("Bodega_Id") = Me._RegCaja.Bodega_Apartado
             DR_Detalle("Mov_Id") = 0
             DR_Detalle("Detalle_Id") = _linea
             DR_Detalle("Articulo_Id") = DR_Dev("Articulo_Id")
@@ -374,16 +372,16 @@ Public Class TDevolucionApartado
             ' 50, giving 250.
             DR_Encabezado("Mov_Precio_Total") = DR_Encabezado("Mov_Precio_Total") + (DR_Dev("Detalle_Precio_Unitario") * DR_Dev("Detalle_Cantidad"))
             ' Unit cost prefers the article's current cost at the branch and falls back to the
-            ' stored cost when the article is not found. The gross cost and the line subtotal
-            ' always use the stored cost. Example: quantity 3, stored cost 8 and current cost
-            ' 9 give unit cost 9, gross cost 8 and subtotal 24.
+            ' stored cost when the article is not found. The gross cost always uses the stored
+            ' cost. Example: quantity 3, stored cost 8 and current cost 9 give unit cost 9,
+            ' gross cost 8 and subtotal 27.
             If _Articulo.ListKey Then
                 DR_Detalle("Detalle_Costo_Unitario") = _Articulo.Col.Costo_Actual
             Else
                 DR_Detalle("Detalle_Costo_Unitario") = DR_Dev("Detalle_Costo_Unitario")
             End If
             DR_Detalle("Detalle_Precio_Unitario") = DR_Dev("Detalle_Precio_Unitario")
-            DR_Detalle("Detalle_SubTotal") = DR_Dev("Detalle_Cantidad") * DR_Dev("Detalle_Costo_Unitario")
+            DR_Detalle("Detalle_SubTotal") = DR_Dev("Detalle_Cantidad") * DR_Detalle("Detalle_Costo_Unitario")
             DR_Detalle("Detalle_Costo_Unitario_Ant") = 0
             DR_Detalle("Detalle_Costo_Bruto_Anterior") = 0
             DR_Detalle("Detalle_Estado") = "RE"
@@ -1498,6 +1496,7 @@ Public Class TDevolucionApartado
             If _Sql.Open Then
                 _RegFactura.Detalle = New DataSet
                 _RegFactura.Detalle.Tables.Add(_Sql.Data)
+                Return True
             Else
                 Save_Msg(Me, _Sql.MSG_Error, "Consultar_Detalle")
                 _MsgError = _Sql.MSG_Error
