@@ -153,11 +153,12 @@ Partial Public Class TDevolucion : Inherits WELVAVEX.AccesoTablas.TManagerTable
                             Dim Apartado As New TApartadoEncabezado(_Transaccion.Conexion)
                             Apartado.Col.Emp_Id = dr("Emp_Id")
                             Apartado.Col.TipoDoc_id = DRCabDoc.Item("TipoDoc_Factura")
-                            Apartado.Col.Suc_Id = dr("Suc_Id")
-                            Apartado.Col.Caja_Id = dr("Caja_Id")
+                            Apartado.Col.Suc_Id = DRCabDoc.Item("Suc_Factura")
+                            Apartado.Col.Caja_Id = DRCabDoc.Item("Caja_Factura")
                             Apartado.Col.Factura_Id = DRCabDoc.Item("Factura_Id")
                             If Not Apartado.Anulacion(False) Then
                                 _MsgError = Apartado.MSG_Error
+                                Return False
                             End If
                         End If
                     End If
