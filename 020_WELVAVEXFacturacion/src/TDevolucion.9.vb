@@ -92,8 +92,8 @@ Partial Public Class TDevolucion
     End Function
 
     ''' <summary>
-    ''' Queues the return document for later processing. Company, branch, register, invoice id and
-    ''' date come from _Cols; only warehouse, classification and subdocument vary per call. Returns
+    ''' Queues the return document for later processing. Company, branch, register and date come
+    ''' from _Cols and the number is _Dev_Id; only warehouse, classification and subdocument vary per call. Returns
     ''' False and sets _MsgError when the insert fails or throws.
     ''' </summary>
     Private Function Insertar_Cola_Documento(ByVal pClasificacion As String, ByVal pBodega_Id As Integer, ByVal pSubDoc_Id As Integer) As Boolean
@@ -110,7 +110,7 @@ Partial Public Class TDevolucion
             Cmd.Into("Doc_Clasificacion", New TValue(pClasificacion))
             ' Every queued row from this class is tagged with TipoFactura, marking it as a return.
             Cmd.Into("Doc_Tipo", New TValue(TipoFactura))
-            Cmd.Into("Doc_Id", New TValue(_Cols.Factura_Id))
+            Cmd.Into("Doc_Id", New TValue(_Dev_Id))
             Cmd.Into("Subdoc_Id", New TValue(pSubDoc_Id))
             ' Starts unsent so the row is still pending in the queue.
             Cmd.Into("Doc_Enviado", New TValue(False))
