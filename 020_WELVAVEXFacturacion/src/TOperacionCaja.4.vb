@@ -119,6 +119,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 End If
             Else
                 _MsgError = Query.MSG_Error
+                Me._Transaccion.RollBack()
                 Return False
             End If
 

@@ -181,6 +181,7 @@ Partial Public Class TOperacionCaja
 
             If Not _SpCab.Execute() Then
                 _MsgError = _SpCab.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
 

@@ -322,6 +322,7 @@ Partial Public Class TOperacionCaja
                 Return True
             Else
                 _MsgError = _Sp.MSG_Error
+                _Transaccion.RollBack()
                 Return False
             End If
         Catch ex As Exception

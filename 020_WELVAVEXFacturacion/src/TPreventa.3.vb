@@ -483,6 +483,7 @@ Partial Public Class TPreventa
             Else
                 MENSAJES.Save_Msg(Me, _updPreventa.MSG_Error, "Act_Estado_Preventa")
                 _MsgError = _updPreventa.MSG_Error
+                Me._Transaccion.RollBack()
                 Return False
             End If
 
