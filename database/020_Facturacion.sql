@@ -1278,7 +1278,8 @@ CREATE TABLE Exp_Suborden_Encabezado_Par (
 )
 GO
 
--- TFactura.11.vb:220
+-- TFactura.11.vb:220; TUbicacion.Record_Load reads Latitud, Longitud, Nivel4_Id and Ubicacion_Telefono
+-- without a null check and its Insert writes none of them, so they default to 0.
 CREATE TABLE Exp_Ubicacion (
     CC_Id int NULL,
     Color_Id int NULL,
@@ -1287,8 +1288,8 @@ CREATE TABLE Exp_Ubicacion (
     Ubicacion_Ultimo_CI varchar(255) NULL,
     Ubicacion_Ultimo_RFC varchar(255) NULL,
     Ubicacion_Fec_Actualizacion datetime NULL,
-    Latitud float NULL,
-    Longitud float NULL,
+    Latitud float NULL DEFAULT 0,
+    Longitud float NULL DEFAULT 0,
     Ubicacion_eMail varchar(255) NULL,
     Ubicacion_Ultima_Orden datetime NULL,
     Emp_Id int NULL,
@@ -1300,7 +1301,7 @@ CREATE TABLE Exp_Ubicacion (
     Nivel1_Id int NULL,
     Nivel2_Id int NULL,
     Nivel3_Id int NULL,
-    Nivel4_Id int NULL,
+    Nivel4_Id int NULL DEFAULT 0,
     Socio_Id bigint NULL,
     Ubicacion_Compania varchar(255) NULL,
     Ubicacion_Barrio varchar(255) NULL,
@@ -1308,7 +1309,7 @@ CREATE TABLE Exp_Ubicacion (
     Ubicacion_Observaciones varchar(255) NULL,
     Ubicacion_Codigo_Postal varchar(255) NULL,
     Ubicacion_Principal bit NULL,
-    Ubicacion_Telefono varchar(255) NULL,
+    Ubicacion_Telefono varchar(255) NULL DEFAULT '0',
     Ubicacion_Direccion_Id int NULL
 )
 GO

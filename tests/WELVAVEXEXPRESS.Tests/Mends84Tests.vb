@@ -16,6 +16,7 @@ Public Class Mends84Tests
             Dim vUbicacion As New TUbicacion(Conexion())
             vUbicacion.Col.Emp_id = vEmpresa
             vUbicacion.Col.Ubicacion_Nombre = vNombre
+            vUbicacion.Col.Ubicacion_Ultima_Orden = Today
             Assert.True(vUbicacion.Insert(), vUbicacion.MSG_Error)
             vIds.Add(vUbicacion.Col.Ubicacion_Id)
         Next
@@ -24,6 +25,12 @@ Public Class Mends84Tests
         Dim vLista As New TUbicacion(Conexion())
         Assert.True(vLista.List(New ParamFilter With {.Empresa = vEmpresa, .TipoFiltro = TParam.Empresa}), vLista.MSG_Error)
         Assert.Equal(3, vLista.Data.Tables(0).Rows.Count)
+
+        Dim vLectura As New TUbicacion(Conexion())
+        vLectura.Col.Emp_id = vEmpresa
+        vLectura.Col.Ubicacion_Id = "2"
+        Assert.True(vLectura.ListKey(), vLectura.MSG_Error)
+        Assert.Equal("Bodega", vLectura.Col.Ubicacion_Nombre)
     End Sub
 
     <Fact>
