@@ -163,6 +163,7 @@ Public Class TEnvioCorreo
                         If Not String.IsNullOrEmpty(MensajeError) Then
                             ' Entries with a bad address are not sent; the attempt is counted and
                             ' the message stored.
+                            vCorreo.MensajeError = MensajeError
                             Actualizo_Cola_Actual(vCorreo)
                         Else
                             vCorreo.Cuerpo = Get_HTML(2)
@@ -187,10 +188,11 @@ Public Class TEnvioCorreo
                             ' threads give 5 per batch.
                             If ListaCorreos.Count = vCantidadXHilo Then
                                 DispatchMails(ListaCorreos, pHilos)
+                                vError &= ErroresEnvio(ListaCorreos)
                                 ListaCorreos.Clear()
                             End If
 
-                            If MensajeError <> "" Then vError &= "Error en consecutivo #" & Id.ToString & ". " & MensajeError & ". "
+                            If MensajeError <> "" Then vError &= "Error en consecutivo #" & vCorreo.Id.ToString & ". " & MensajeError & ". "
                             ' The QR and barcode files only feed the HTML already rendered into
                             ' the PDF, so they can be removed now.
                             If File.Exists(My.Application.Info.DirectoryPath & "\Imagen_QR\" & "QR" & vCorreo.Id) Then My.Computer.FileSystem.DeleteFile(My.Application.Info.DirectoryPath & "\Imagen_QR\" & "QR" & vCorreo.Id)
@@ -198,7 +200,10 @@ Public Class TEnvioCorreo
                         End If
                     Next
                     ' Sends the remainder that did not fill a batch.
-                    If ListaCorreos.Count > 0 Then DispatchMails(ListaCorreos, pHilos)
+                    If ListaCorreos.Count > 0 Then
+                        DispatchMails(ListaCorreos, pHilos)
+                        vError &= ErroresEnvio(ListaCorreos)
+                    End If
                     MensajeProgreso = "ENVIANDO"
                 End If
             Else
@@ -227,6 +232,14 @@ Public Class TEnvioCorreo
         End Try
     End Function
 
+    Private Function ErroresEnvio(ByVal Correos As List(Of EmailToSend)) As String
+        Dim vTexto As String = ""
+        For Each vCorreo As EmailToSend In Correos
+            If vCorreo.MensajeError <> "" Then vTexto &= "Error en consecutivo #" & vCorreo.Id.ToString & ". " & vCorreo.MensajeError & ". "
+        Next
+        Return vTexto
+    End Function
+
     ''' <summary>
     ''' Send runs outside the lock, so up to pHilos SMTP sends overlap; only the database writes are
     ''' serialized.
@@ -237,25 +250,33 @@ Public Class TEnvioCorreo
         Parallel.ForEach(Correos, opciones,
                          Sub(Mail As EmailToSend)
                              Dim vResultado As Boolean = Send(Mail)
-                             Try
-                                 ProcesarCorreo(vResultado, Mail)
-                             Catch ex As Exception
-                                 ' Any exception while recording the outcome rolls the shared
-                                 ' connection back.
-                                 _Transaccion.Conexion.RollBack()
-                             End Try
+                             SyncLock bdProceso
+                                 Try
+                                     ProcesarCorreo(vResultado, Mail)
+                                 Catch ex As Exception
+                                     ' Any exception while recording the outcome rolls the shared
+                                     ' connection back.
+                                     _Transaccion.Conexion.RollBack()
+                                 End Try
+                             End SyncLock
                          End Sub)
     End Sub
 
     Private Sub ProcesarCorreo(ByVal pResultado As Boolean, ByVal pMail As EmailToSend)
         ' All workers share one connection and transaction, so only one thread at a time may begin
-        ' and commit. The history insert and the queue delete share a transaction. Both helpers
-        ' log and swallow their own errors, so the commit still runs when one of them fails.
+        ' and commit. The history insert and the queue delete share a transaction. The history
+        ' insert rethrows its errors, so a failed insert skips the delete and counts a failed
+        ' attempt instead.
         SyncLock bdProceso
             _Transaccion.Conexion.BeginTransaction()
             If pResultado Then
-                Insertar_Cola_Histo(pMail)
-                Borra_Cola_Actual(pMail)
+                Try
+                    Insertar_Cola_Histo(pMail)
+                    Borra_Cola_Actual(pMail)
+                Catch ex As Exception
+                    pMail.MensajeError = ex.Message
+                    Actualizo_Cola_Actual(pMail)
+                End Try
             Else
                 Actualizo_Cola_Actual(pMail)
             End If
@@ -434,10 +455,12 @@ Public Class TEnvioCorreo
         ' Level Q lets the code survive about a quarter of its modules being damaged.
         ' GetGraphic(20) draws 20 pixels per module.
         Dim vaux = vCodigoQR.CreateQrCode(pTexto, QRCodeGenerator.ECCLevel.Q)
-        Dim vGrafico As New QRCode(vaux)
-        Dim vImagen As Bitmap = vGrafico.GetGraphic(20)
         Dim ms As New MemoryStream()
-        vImagen.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+        Using vGrafico As New QRCode(vaux)
+            Using vImagen As Bitmap = vGrafico.GetGraphic(20)
+                vImagen.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
+        End Using
         'Devuelvo el maco con la imagen
         Return ms
     End Function
@@ -453,8 +476,9 @@ Public Class TEnvioCorreo
             If System.IO.File.Exists(vPathDLL & "\Imagen_QR\" & pNombreArchivo) Then
                 My.Computer.FileSystem.DeleteFile(vPathDLL & "\Imagen_QR\" & pNombreArchivo)
             End If
-            Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(pStream)
-            img.Save(vPathDLL & "\Imagen_QR\" & pNombreArchivo)
+            Using img As System.Drawing.Image = System.Drawing.Image.FromStream(pStream)
+                img.Save(vPathDLL & "\Imagen_QR\" & pNombreArchivo)
+            End Using
             Return vPathDLL & "\Imagen_QR\" & pNombreArchivo
         Catch ex As Exception
             Return ""
@@ -656,6 +680,7 @@ Public Class TEnvioCorreo
             End If
         Catch ex As Exception
             WELVAVEX.MENSAJES.Save_Msg(ex)
+            Throw
         End Try
     End Sub
 
@@ -665,7 +690,7 @@ Public Class TEnvioCorreo
             miSQL.Table = "PV_Cola_Envio_Correo"
             ' The increment is evaluated in the database on the current value.
             miSQL.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.Sumar, New TValue(1)))
-            miSQL.SetValue("Cola_MSG_Error", New TValue(MensajeError))
+            miSQL.SetValue("Cola_MSG_Error", New TValue(pRow.MensajeError))
             miSQL.SetValue("Cola_Ultimo_Envio", New TGetDate)
             miSQL.Where(New TField("Consecutivo"), New TValue(pRow.Id))
             If Not miSQL.Execute Then
@@ -691,16 +716,16 @@ Public Class TEnvioCorreo
 
     Private Function Send(ByVal pMail As EmailToSend) As Boolean
         Dim vResultado = True
-        MensajeError = ""
+        pMail.MensajeError = ""
         ' Missing server, sender or recipient fails the send before any message is built.
         If pMail.Correo_Servidor = "" Then
-            MensajeError = "El servidor de correo no esta definido."
+            pMail.MensajeError = "El servidor de correo no esta definido."
             vResultado = False
         ElseIf pMail.Correo_Remitente = "" Then
-            MensajeError = "El usuario de correo no esta definido."
+            pMail.MensajeError = "El usuario de correo no esta definido."
             vResultado = False
         ElseIf pMail.Correo_Origen = "" Then
-            MensajeError = "Sin correo destinatario"
+            pMail.MensajeError = "Sin correo destinatario"
             vResultado = False
         End If
 
@@ -751,14 +776,14 @@ Public Class TEnvioCorreo
 
                     ' Realiza el envio del correo
 
-                    Dim smtpObj As New SmtpClient With {
+                    Using smtpObj As New SmtpClient With {
                             .Host = pMail.Correo_Servidor,
                             .Port = pMail.Correo_Puerto,
                             .EnableSsl = pMail.Correo_SSL,
                             .Credentials = New System.Net.NetworkCredential(pMail.Correo_Remitente, pMail.Correo_Password)
                         }
-                    smtpObj.Send(msgCorreo)
-                    smtpObj.Dispose()
+                        smtpObj.Send(msgCorreo)
+                    End Using
                     ' Attachment streams are disposed only after a successful send.
                     For Each archivo As ArchivosStream In pMail.AdjuntoStream
                         archivo.Archivo.Dispose()
@@ -767,7 +792,7 @@ Public Class TEnvioCorreo
 
                 Catch ex As Exception
                     msgCorreo.Dispose()
-                    MensajeError = "Problemas al enviar el correo, favor validar los parámetros de envío de correo" & "" & " (" & ex.Message & ")"
+                    pMail.MensajeError = "Problemas al enviar el correo, favor validar los parámetros de envío de correo" & "" & " (" & ex.Message & ")"
                     vResultado = False
                 End Try
             End Using
