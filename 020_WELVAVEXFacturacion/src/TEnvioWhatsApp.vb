@@ -217,8 +217,12 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             If pResultado Then
                 'transfiere a histórico
-                Me.Insertar_Cola_Histo(pMail)
-                Me.Borra_Cola_Actual(pMail)
+                Try
+                    Me.Insertar_Cola_Histo(pMail)
+                    Me.Borra_Cola_Actual(pMail)
+                Catch ex As Exception
+                    Me.Actualizo_Cola_Actual(pMail, ex.Message)
+                End Try
             Else
                 'Actualizar intento
                 Me.Actualizo_Cola_Actual(pMail, pMensaje_Error)
@@ -311,9 +315,14 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
     Private Function Crear_Enviar_PDF_WA(ByRef pEmail As EmailToSend, PTipoDocumento As String, pFactura_Id_Completo As String, pEmp_Id As Short, pDocumento_Id As String, pRuta_Envio_Factura As String, pNumero_Telefono As String) As IO.MemoryStream
 
-        ' Rendering and PDF generation are outside this method's Try. Their exceptions end the
-        ' whole batch and leave this row's attempt count as it was.
-        Dim _Html As String = Me.XmlToHttp(pEmail)
+        ' A rendering or PDF generation error records a failed attempt for this row.
+        Dim _Html As String = ""
+        Try
+            _Html = Me.XmlToHttp(pEmail)
+        Catch ex As Exception
+            Me.ProcesarWA(False, pEmail, ex.Message)
+            Return Nothing
+        End Try
         Dim _Nombre_Archivo As String
 
         ' Types 3 and 5 name the attachment as a return. All others are named as an invoice.
@@ -343,10 +352,12 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Dim TParamEmpresa As WELVAVEX.AccesoTablas.TRegParamEmpresa = Nothing
         Dim Manager As Welvavex.Parametros.TParametrosEmpresa = New Welvavex.Parametros.TParametrosEmpresa(_Transaccion.Conexion)
 
-        ' If Load fails, TParamEmpresa stays Nothing and the next line throws outside any Try
-        ' here. The exception reaches the batch Catch in ProcesaColaWhatsApp and ends the run.
+        ' If Load fails, a failed attempt is recorded for this row and nothing is sent.
         If Manager.Load(pEmp_Id) Then
             TParamEmpresa = Manager.Param
+        Else
+            Me.ProcesarWA(False, pEmail, "Error: No existen parámetros definidos para la empresa.")
+            Return Nothing
         End If
 
         ' The three placeholders are filled before the checks below. Each empty setting records a
@@ -382,20 +393,21 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
             Return Nothing
         End If
 
-        Dim Contenido_PDF As New IO.MemoryStream(WApdfConverter.GeneratePdf(_Html))
-
         Dim arch As New ArchivosStream(String.Format("{0}.pdf", _Nombre_Archivo), ETipoContenido.PDF)
         Try
+            Dim Contenido_PDF As New IO.MemoryStream(WApdfConverter.GeneratePdf(_Html))
+
             ' An existing PDF with the same name is kept, not overwritten, and the link to it is
             ' still sent.
             If Not My.Computer.FileSystem.FileExists(_Ruta_Archivo) Then
                 arch.Archivo = Contenido_PDF
-                Dim PdfFile As New IO.FileStream(_Ruta_Archivo, IO.FileMode.CreateNew)
+                Using PdfFile As New IO.FileStream(_Ruta_Archivo, IO.FileMode.CreateNew)
 
-                ' The MemoryStream was built from a byte array, so its position is 0 and CopyTo
-                ' writes the whole PDF.
-                arch.Archivo.CopyTo(PdfFile)
-                PdfFile.Close()
+                    ' The MemoryStream was built from a byte array, so its position is 0 and CopyTo
+                    ' writes the whole PDF.
+                    arch.Archivo.CopyTo(PdfFile)
+                    PdfFile.Close()
+                End Using
 
             End If
 
@@ -501,14 +513,15 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
             Insert.Into("FacturaTipo_ID", New TValue(pRow.pFactura_Tipo))
             Insert.Into("Cola_Telefono", New TValue(pRow.pTelefono))
 
-            ' Errors are logged and not rethrown, so ProcesarWA commits even when this row was not
-            ' written.
+            ' Errors are logged and rethrown, so ProcesarWA keeps the queue row when this row was
+            ' not written.
             If Not Insert.Execute Then
                 Throw New Exception(Insert.MSG_Error)
             End If
 
         Catch ex As Exception
             WELVAVEX.MENSAJES.Save_Msg(ex)
+            Throw
         End Try
 
     End Sub
