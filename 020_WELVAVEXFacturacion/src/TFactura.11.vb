@@ -182,23 +182,23 @@ Partial Public Class TFactura
             End With
 
             If _QInsert.Open Then
-                If (_QInsert.Data.Rows.Count > 0) Then
+                If (_QInsert.Data.Rows.Count > 0) AndAlso Not IsDBNull(_QInsert.Data.Rows(0).Item("Diferencia")) Then
                     If (_QInsert.Data.Rows(0).Item("Diferencia") = 0) Then
                         Return True
                     Else
                         Return False
                     End If
                 End If
-                ' An empty result, a failed Open (the function falls to its default) and a caught
-                ' exception all return False, so a failed check prints as "not the last delivery".
+                ' An empty result or a null sum returns False. A failed Open or a caught exception is passed
+                ' up to ImprimirValeEntrega, which then returns False with the error kept.
                 Return False
             End If
+            Throw New Exception(_QInsert.MSG_Error)
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, "EsUltimaEntregaVale")
-            ' This message is overwritten with "" when the union in ImprimirValeEntrega then opens
-            ' successfully.
+            ' The exception is rethrown so that ImprimirValeEntrega stops and keeps this message.
             Me._MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 #End Region
