@@ -289,8 +289,8 @@ Partial Public Class TFactura
             Else
                 ' A failed open is logged under the method name and returns False. _Data, _Cols
                 ' and _Eof are left untouched, so a previously loaded record stays in place.
-                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Q.MSG_Error, "ListKey_Union")
-                _MsgError = Q.MSG_Error
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, UQ.MSG_Error, "ListKey_Union")
+                _MsgError = UQ.MSG_Error
                 Return False
             End If
         Catch ex As Exception
