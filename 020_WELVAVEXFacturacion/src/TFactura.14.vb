@@ -39,7 +39,6 @@ Partial Public Class TFactura
                 Call .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.Factura_Exenta))
                 Call .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 Call .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
-                Call .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                 ' With pEstado "IN" the document is matched by its external-service number
                 ' pFacturaServExterno instead of by Factura_Id alone.
