@@ -159,7 +159,7 @@ Partial Public Class TFactura
                             ' company parameters, with TipoCambio fixed at 1.
                             .Moneda = mMonedaLocal
                             .Fecha = _Cols.Fecha
-                            .Monto = mRowAseguradora("Poliza_Monto_Cliente")
+                            .Monto = If(mRowAseguradora("Poliza_Monto_Cliente") > 0, mRowAseguradora("Poliza_Monto_Cliente"), mRowAseguradora("Monto_Cliente"))
                             .Saldo = 0
                             ' For Suc_Id 3, Caja_Id 1 and Factura_Id 1502 the concept is "Factura
                             ' 3-1-1502".
