@@ -94,6 +94,7 @@ Partial Public Class TFactura
             If cmd.Open Then
                 _Cols.Detalle = New DataSet
                 _Cols.Detalle.Tables.Add(cmd.Data)
+                Return True
             Else
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, cmd.MSG_Error, "Consulta_Detalle")
                 _MsgError = cmd.MSG_Error
@@ -180,6 +181,7 @@ Partial Public Class TFactura
                 pDtImpuestos = cmd.Data
                 Return True
             Else
+                _MsgError = cmd.MSG_Error
                 Return False
             End If
         Catch ex As Exception
