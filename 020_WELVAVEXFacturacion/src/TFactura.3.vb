@@ -133,6 +133,7 @@ Partial Public Class TFactura
     Public Function verificarSeries(ByVal pSeries As DataSet, ByVal pEsCambio As Boolean) As DataSet
         Dim r As DataRow
         Dim vQuery As New TQuery(_Transaccion.Conexion)
+        _MsgError = ""
         For Each r In pSeries.Tables(0).Rows
             If r("Serie") <> "" Then
                 vQuery.Clear()
@@ -154,10 +155,10 @@ Partial Public Class TFactura
                     ' _Eof reflects only the last row that was checked.
                     _Eof = vQuery.RowCount <= 0
                     Me.Clear()
-                    _MsgError = ""
                 Else
                     WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, vQuery.MSG_Error, "verificarSeries")
                     _MsgError = vQuery.MSG_Error
+                    r("Estado") = "ER"
                 End If
             Else
                 ' A blank serial is allowed only when changing serials, because CambiarSeries
@@ -279,8 +280,8 @@ Partial Public Class TFactura
                 Me._Cols.Initialize()
                 Return True
             Else
-                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Query.MSG_Error, "List_Factura_Consumo")
-                _MsgError = Query.MSG_Error
+                WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, QueryU.MSG_Error, "List_Factura_Consumo")
+                _MsgError = QueryU.MSG_Error
                 Return False
             End If
         Catch ex As Exception
