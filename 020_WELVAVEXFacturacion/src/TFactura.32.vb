@@ -47,7 +47,7 @@ Partial Public Class TFactura
             End With
 
             ' This must run before sql_4 is built, because t_descuento is placed into sql_4 as a
-            ' fixed value. If Open fails here, nothing is thrown and the exempt total stays 0.
+            ' fixed value. If Open fails here, the query error is thrown.
             With sql_3
                 ' IsNull turns an empty sum into 0. Example: 2 units at 5.00 and 1 unit at 10.00,
                 ' both fully exempt, give 20.00.
@@ -57,6 +57,8 @@ Partial Public Class TFactura
                     If .RowCount > 0 Then
                         t_descuento = .Data.Rows(0).Item("Total")
                     End If
+                Else
+                    Throw New System.Exception(.MSG_Error)
                 End If
             End With
             With sql
@@ -80,7 +82,7 @@ Partial Public Class TFactura
                 .GroupBy("", "Impuesto_Porc_Exoneracion")
             End With
 
-            Dim Impuestos_Validos As New TJoin(TTipoJoin.InnerJoin, sql, "B")
+            Dim Impuestos_Validos As New TJoin(TTipoJoin.LeftJoin, sql, "B")
             Impuestos_Validos.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
 
             With sql_4
