@@ -59,9 +59,9 @@ Partial Public Class TFactura
                      WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("PVS", "Servicio_Id"))
             End With
 
-            ' This is an inner join, so a saved service line with no row in PV_Servicio_Impuesto
-            ' is not returned at all.
-            Dim JoinFuera As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, QTmp, "tmp")
+            ' This is a left join, so a saved service line with no row in PV_Servicio_Impuesto
+            ' comes back with null tax columns and uses the saved figures.
+            Dim JoinFuera As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, QTmp, "tmp")
             With JoinFuera
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"),
                      WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("tmp", "Emp_Id"))
@@ -106,10 +106,9 @@ Partial Public Class TFactura
                        WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Me._Cols.Caja_Id))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_id"),
                        WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Me._Cols.Factura_Id))
-                ' This filter does not match the Detalle_Total column. For a taxed line it tests
-                ' only the tax portion, Detalle_Monto * pct / 100, so a 0% rate or a zero amount
-                ' drops the line. For other lines, a saved total of 0 drops it.
-                .Where(New WELVAVEX.AccesoDatos.TField("", "case when tmp.Impuesto_Porcentaje is null then A.Detalle_Total else A.Detalle_Monto * (tmp.Impuesto_Porcentaje /100) end"),
+                ' This filter matches the Detalle_Total column, so a line is dropped only when
+                ' its printed total is 0.
+                .Where(New WELVAVEX.AccesoDatos.TField("", "case when tmp.Impuesto_Porcentaje is null then A.Detalle_Total else A.Detalle_Monto * (1 + (tmp.Impuesto_Porcentaje /100)) end"),
                        WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(0))
             End With
 
