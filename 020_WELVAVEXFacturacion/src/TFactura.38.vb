@@ -28,9 +28,9 @@ Partial Public Class TFactura
                     Maximo = .Data.Rows(0)("Maximo") + 1
                 End If
             Else
-                ' A failed query also yields 1 rather than an error, so callers cannot tell it
-                ' apart from an empty invoice.
-                Maximo = 1
+                ' A failed query raises an error, so callers can tell it apart from an
+                ' empty invoice.
+                Throw New Exception("DetalleMaximoPendiente " & .MSG_Error & " " & .SQL)
             End If
         End With
 
