@@ -121,7 +121,7 @@ Partial Public Class TFactura
 
 
     ''' <summary>
-    ''' Marks the payments linked to the current invoice as registered ("RE").
+    ''' Marks the approved ("AP") payments linked to the current invoice as registered ("RE").
     ''' </summary>
     Public Function Actualiza_Factura_ServExterno() As Boolean
         Try
@@ -140,6 +140,7 @@ Partial Public Class TFactura
                 .where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
                 .where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
                 .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
 
                 If .Execute() Then
                     If .RowAfected > 0 Then
@@ -161,6 +162,7 @@ Partial Public Class TFactura
                 .where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
                 .where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
                 .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
 
                 ' If no row changes here either, the method ends without an explicit Return, so it
                 ' yields False, the Boolean default.
