@@ -129,9 +129,9 @@ Partial Public Class TFactura
                 .Where(New TField("TDSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(pAutorizador_Id))
             End With
 
-            ' Inner join: a ticket is returned only if it has a matching Factura_Devolucion row.
+            ' Left join: a ticket is returned with or without a matching Factura_Devolucion row.
             ' The receipt query has no such join.
-            Dim JoinFacturaDevolucion As New TJoin(TTipoJoin.InnerJoin, "Factura_Devolucion", "FD", True)
+            Dim JoinFacturaDevolucion As New TJoin(TTipoJoin.LeftJoin, "Factura_Devolucion", "FD", True)
             With JoinFacturaDevolucion
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
                 .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
@@ -262,7 +262,7 @@ Partial Public Class TFactura
                 .Where(New TField("FDSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(pAutorizador_Id))
             End With
 
-            Dim JoinFacturaDevolucion_ As New TJoin(TTipoJoin.InnerJoin, "Factura_Devolucion", "FD", True)
+            Dim JoinFacturaDevolucion_ As New TJoin(TTipoJoin.LeftJoin, "Factura_Devolucion", "FD", True)
             With JoinFacturaDevolucion_
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
                 .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
