@@ -134,8 +134,8 @@ Partial Public Class TFactura
                 Return True
             Else
                 ' On failure the previous contents of _Data are not replaced.
-                Save_Msg(Me, Sql_Fact.MSG_Error, "List_Fact_Devolucion")
-                _MsgError = Sql_Fact.MSG_Error
+                Save_Msg(Me, Union.MSG_Error, "List_Fact_Devolucion")
+                _MsgError = Union.MSG_Error
                 Return False
             End If
 
