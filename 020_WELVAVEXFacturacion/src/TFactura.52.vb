@@ -244,8 +244,8 @@ Partial Public Class TFactura
             End If
         Else
 
-            ' A failed query also yields 1, and no error message is set.
-            Return 1
+            ' A failed query raises an exception that carries the query's error message.
+            Throw New Exception(mQuery.MSG_Error)
 
         End If
 
