@@ -126,8 +126,8 @@ Partial Public Class TFactura
                 _Cols.Initialize()
                 Return True
             Else
-                Metodos.Save_Msg(Me, Qry_Fact.MSG_Error, "List_Fact_For_Devolucion")
-                _MsgError = Qry_Fact.MSG_Error
+                Metodos.Save_Msg(Me, Union.MSG_Error, "List_Fact_For_Devolucion")
+                _MsgError = Union.MSG_Error
                 Return False
             End If
         Catch ex As Exception
