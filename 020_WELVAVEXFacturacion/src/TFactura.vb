@@ -507,8 +507,9 @@ Partial Public Class TFactura
 
         If Q.Open Then
             For Each W As DataRow In Q.Data.Rows
-                Insertar_Cola_Comprometido(_Cols.Suc_Id, CInt(W.Item("Bodega_Id")), CStr(W.Item("Articulo_Id")), CDbl(W.Item("Detalle_Cantidad")))
+                If Not Insertar_Cola_Comprometido(_Cols.Suc_Id, CInt(W.Item("Bodega_Id")), CStr(W.Item("Articulo_Id")), CDbl(W.Item("Detalle_Cantidad"))) Then Return False
             Next
+            Return True
         End If
 
     End Function
