@@ -47,11 +47,11 @@ Partial Public Class TFacturaLinea
             QDescuentos.Where(New TField("B", "Articulo_id"), OperadoresFiltros.EqualsTo, New TValue(pAXS.Articulo_Id))
             ' Style 112 gives yyyymmdd, 8 characters, so text order matches date order and the
             ' time of day is ignored.
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Inicio"), "112", "Laboratorio_Fecha_Inicio", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Inicio", 8))
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Final"), "112", "Laboratorio_Fecha_Final", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Final", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Inicio"), "112", "Laboratorio_Fecha_Inicio", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Inicio", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Final"), "112", "Laboratorio_Fecha_Final", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Final", 8))
             ' Style 108 gives hh:mi:ss, 8 characters, so only the time of day is compared.
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Inicio"), "108", "Laboratorio_Hora_Inicio", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Inicio", 8))
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Final"), "108", "Laboratorio_Hora_Final", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Final", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Inicio"), "108", "Laboratorio_Hora_Inicio", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Inicio", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Final"), "108", "Laboratorio_Hora_Final", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Final", 8))
             QDescuentos.Where(New TField("A", "Laboratorio_Activo"), OperadoresFiltros.EqualsTo, New TValue(True))
 
             ' Values 1 to 6 select Laboratorio_Dia1 to Laboratorio_Dia6. Any other value,
