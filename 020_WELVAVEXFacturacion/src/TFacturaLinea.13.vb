@@ -47,7 +47,7 @@ Partial Public Class TFacturaLinea
 
         _Qy.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
         _Qy.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Now))
-        _Qy.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Now))
+        _Qy.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
 
         _Qy.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
         _Qy.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
@@ -233,8 +233,7 @@ Partial Public Class TFacturaLinea
                 ' The filter replaces this copy, so _Qy.Data stays as read.
                 _Dt = _Qy.Data.Copy
 
-                ' If the customer filter fails or keeps no rows, the new, unfilled _Reg is
-                ' still returned, not Nothing.
+                ' If the customer filter fails or keeps no rows, Nothing is returned.
                 If Determina_Promociones_Cliente(_Dt, pEmp_id, pCliente_id, pCliente_Tipo) Then
                     If _Dt.Rows.Count > 0 Then
 
@@ -252,11 +251,11 @@ Partial Public Class TFacturaLinea
                         _Reg.AplicaExpress = _Dt.Rows(0)("Promocion_Aplica_Express")
                         _Reg.AplicaMonedero = _Dt.Rows(0)("Promocion_Aplica_Monedero")
 
-
+                        Return _Reg
                     End If
                 End If
 
-                Return _Reg
+                Return Nothing
 
             Else
                 Return Nothing
