@@ -54,7 +54,7 @@ Partial Public Class TFacturaLinea
         Dim vQuery As New TQuery(_Transaccion.Conexion)
         Dim aImpuestos As New DataTable("Impuestos")
         aImpuestos.Columns.Add("Impuesto_Id")
-        aImpuestos.Columns.Add("Impuesto_Porcentaje")
+        aImpuestos.Columns.Add("Impuesto_Monto")
         vQuery.Selected(New TField("A", "Impuesto_Id"))
         vQuery.Selected(New TField("B", "Impuesto_Porcentaje", "Impuesto_Monto"))
         vQuery.From(New TFrom("Impuesto_Articulo", "A", True))
@@ -68,8 +68,8 @@ Partial Public Class TFacturaLinea
         vQuery.Where(New TField("B", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
         ' Only taxes marked as applying to sales at this branch are returned.
         vQuery.Where(New TField("B", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
-        ' An empty table is returned on no rows or a failed query, never Nothing, so callers can
-        ' always iterate the result.
+        ' An empty table is returned on no rows, never Nothing, so callers can always iterate the
+        ' result; a failed query is logged and raised.
         If vQuery.Open Then
             If vQuery.RowCount > 0 Then
                 vQuery.Data.TableName = "Impuestos"
@@ -78,7 +78,8 @@ Partial Public Class TFacturaLinea
                 Return aImpuestos
             End If
         Else
-            Return aImpuestos
+            Metodos.Save_Msg(Me, vQuery.MSG_Error, "Determina_Impuestos")
+            Throw New Exception(vQuery.MSG_Error)
         End If
     End Function
 
