@@ -149,7 +149,7 @@ Partial Public Class TFacturaLinea
             ' article plan has no row.
             Dim porcCat As Double = Determina_Categoria_Porcentaje(pEmp_id, pCategoria_Id, pSuc_id, Monedero, pArt_id, pSubCategoria_Id, pSubCategoria2_Id, pSubCategoria3_Id, pSubCategoria4_Id)   'se optiene el monedero por categoria
 
-            SqlJoin1 = New TJoin(TTipoJoin.FullJoin, "Monedero_Plan_Sucursal", "B", True)
+            SqlJoin1 = New TJoin(TTipoJoin.InnerJoin, "Monedero_Plan_Sucursal", "B", True)
             With SqlJoin1
                 .Where(New TField("B", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
@@ -174,6 +174,7 @@ Partial Public Class TFacturaLinea
             With qrySqlMonederoCategoria
                 .Selected(New TField("C", "Monedero_Porcentaje"))
                 .From(New TFrom("Monedero_Plan", "A", True))
+                .From(SqlJoin1)
                 .From(SqlJoin2)
                 .From(SqlJoin3)
                 .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TValue(pEmp_id))
