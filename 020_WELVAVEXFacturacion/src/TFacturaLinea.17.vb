@@ -71,8 +71,9 @@ Partial Public Class TFacturaLinea
                 Return Nothing
             End If
         Catch ex As Exception
-            ' Any failure yields Nothing without logging or setting _MsgError, so callers cannot
-            ' tell an error from "no discount".
+            ' Any failure is logged, sets _MsgError and yields Nothing.
+            Call Metodos.Save_Msg(Me, ex.Message, "Obtiene_Descuentos_Aseguradora_Articulo_Express")
+            Me._MsgError = ex.Message
             Return Nothing
         End Try
 
