@@ -22,7 +22,7 @@ Partial Public Class TFacturaLinea
                                                                 ByVal pCliente_id As Integer) As DataSet
         Try
             Dim vSql As New TQuery(_Transaccion.Conexion)
-            Dim vImpuesto As Integer = 0
+            Dim vImpuesto As Decimal = 0
             Dim vaData As DataTable
             Dim Cliente As New TCliente(_Transaccion.Conexion)
 
