@@ -66,17 +66,47 @@ Partial Public Class TFacturaLinea
             vJoin_xTipoAlerta.Where(New TField("I", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TField("TA", "PV_Tipo_Alerta_Id"))
             vJoin_xTipoAlerta.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
 
+            Dim vJoin_pAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Sucursal", "AT", True)
+            vJoin_pAlerta.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AT", "PV_Alerta_Id"))
+
+            Dim vJoin_pAlertaArts As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Articulo", "AA", True)
+            vJoin_pAlertaArts.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AA", "PV_Alerta_Id"))
+
+            Dim vJoin_pTipoAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Tipo_Alerta", "TA", True)
+            vJoin_pTipoAlerta.Where(New TField("I", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TField("TA", "PV_Tipo_Alerta_Id"))
+            vJoin_pTipoAlerta.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
+
+            Dim vSubPrioridad As New TQuery(_Transaccion.Conexion)
+
+            vSubPrioridad.Selected(New TField("AA", "Articulo_Id"))
+            vSubPrioridad.Selected(New TMin(New TField("TA", "PV_Tipo_Alerta_Prioridad"), "PV_Tipo_Alerta_Prioridad"))
+            vSubPrioridad.From(New TFrom("PV_Alerta", "I", True))
+            vSubPrioridad.From(vJoin_pAlerta)
+            vSubPrioridad.From(vJoin_pAlertaArts)
+            vSubPrioridad.From(vJoin_pTipoAlerta)
+            vSubPrioridad.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            vSubPrioridad.Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
+            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now()))
+            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now()))
+            vSubPrioridad.Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            vSubPrioridad.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(vArts))
+
+            Dim vJoinPrioridad As New TJoin(TTipoJoin.tjInner, vSubPrioridad, "P")
+            vJoinPrioridad.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Igual, New TField("P", "Articulo_Id"))
+            vJoinPrioridad.Where(New TIsNull(New TField("TA", "PV_Tipo_Alerta_Prioridad"), New TValue("")), OperadoresFiltros.Igual, New TIsNull(New TField("P", "PV_Tipo_Alerta_Prioridad"), New TValue("")))
+
             Dim vSubConsultaArts As New TQuery(_Transaccion.Conexion)
 
             vSubConsultaArts.Selected(New TField("AA", "Articulo_Id"))
-            ' The lowest priority value and the lowest alert id are each taken with their own MIN,
-            ' so they can come from different alerts.
+            ' Only alerts at the item's lowest priority value are kept, so the lowest alert id
+            ' comes from one of those alerts.
             vSubConsultaArts.Selected(New TMin(New TField("TA", "PV_Tipo_Alerta_Prioridad"), "PV_Tipo_Alerta_Prioridad"))
             vSubConsultaArts.Selected(New TMin(New TField("I", "PV_Alerta_Id"), "PV_Alerta_Id"))
             vSubConsultaArts.From(New TFrom("PV_Alerta", "I", True))
             vSubConsultaArts.From(vJoin_xAlerta)
             vSubConsultaArts.From(vJoin_xAlertaArts)
             vSubConsultaArts.From(vJoin_xTipoAlerta)
+            vSubConsultaArts.From(vJoinPrioridad)
             vSubConsultaArts.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             vSubConsultaArts.Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
             ' The alert window includes both its start and its end, checked against the local
@@ -105,9 +135,9 @@ Partial Public Class TFacturaLinea
             vSubAlertas.From(New TFrom("PV_Alerta", "K", True))
             vSubAlertas.From(vJoinPropios)
 
-            ' Inner join on item id: a result row comes only from an L row that carries that
+            ' Left join on item id: alert data comes only from an L row that carries that
             ' item's id, and L rows get an item id only through J.
-            Dim vJoinAlerta As New TJoin(TTipoJoin.tjInner, vSubAlertas, "L")
+            Dim vJoinAlerta As New TJoin(TTipoJoin.tjLeft, vSubAlertas, "L")
             vJoinAlerta.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("L", "Articulo_Id"))
 
 
@@ -198,10 +228,11 @@ Partial Public Class TFacturaLinea
                 vSQLComisiones.Where(New TField("H", "Comision_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now()))
 
 
-                Dim vJoinComision As New TJoin(TTipoJoin.tjInner, vSQLComisiones, "G")
+                Dim vJoinComision As New TJoin(TTipoJoin.tjLeft, vSQLComisiones, "G")
 
                 vJoinComision.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
                 vJoinComision.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("G", "Suc_id"))
+                vJoinComision.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("G", "Articulo_Id"))
 
                 vSQL.From(vJoinComision)
 
