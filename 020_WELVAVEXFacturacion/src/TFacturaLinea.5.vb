@@ -34,9 +34,9 @@ Partial Public Class TFacturaLinea
       Dim vSql As TQuery = New TQuery(_Transaccion.Conexion)
       Dim vCliente As TCliente = New TCliente(_Transaccion.Conexion)
       Dim vTblImpuesto As DataTable
-      ' The running total is an Integer, so each added Impuesto_Monto is rounded to a whole number
+      ' The running total is a Decimal, so each added Impuesto_Monto keeps its fractional part
       ' when stored.
-      Dim vSumImp As Integer = 0
+      Dim vSumImp As Decimal = 0
 
       vSql.Selected(New TField("A", "Articulo_Id", "ID"))
       vSql.Selected(New TField("A", "Articulo_Nombre", "Nombre"))
