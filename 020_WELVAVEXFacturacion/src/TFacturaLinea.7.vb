@@ -157,6 +157,10 @@ Partial Public Class TFacturaLinea
     Public Function Trasladar_Pedido_Cliente(Emp_Id As Integer, Suc_Id As Integer, Usuario_Id As Integer, Cliente_Id As Integer, Cliente_Nuevo_Id As Integer) As Boolean
 
         Try
+            If Cliente_Id = Cliente_Nuevo_Id Then
+                Return True
+            End If
+
             ' Removes any pending order the new customer already has first. Otherwise the
             ' moved rows would be mixed with it under the same customer.
             Dim Query As New TDelete(_Transaccion.Conexion)
@@ -167,8 +171,7 @@ Partial Public Class TFacturaLinea
             Query.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Usuario_Id))
             Query.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(Cliente_Nuevo_Id))
 
-            ' If both ids are equal, this delete removes that customer's own order, and the
-            ' update then matches no rows.
+            ' Both ids differ here, so this delete never removes the order being moved.
             If Query.Execute Then
                 Dim QueryModif As New TUpdate(_Transaccion.Conexion)
 
