@@ -39,11 +39,13 @@ Partial Public Class TFacturaLinea
                         ' runs when at least one row was read, so the list is never empty.
                         articulos = Mid(articulos, 1, Len(articulos) - 1)
                         table_sed = Buscar_Articulo_Info_Especifico(pEmp_id, pSuc_id, pBod_id, articulos, pCliente_Id, pVer_Incentivos, pSustituto_Id.ToString)
-                        table_sed.TableName = "Sustitutos"
                         If IsNothing(table_sed) = False Then
+                            table_sed.TableName = "Sustitutos"
                             Dim columnsus As New System.Data.DataColumn("Articulo", GetType(System.String))
-                            columnsus.DefaultValue = table_sed.Columns("Id")
                             table_sed.Columns.Add(columnsus)
+                            For Each sus_row As System.Data.DataRow In table_sed.Rows
+                                sus_row("Articulo") = sus_row("Id")
+                            Next
                             table_sed.Columns("Id").ColumnName = "Sustituto"
                             _Data.Tables.Add(table_sed)
                         End If
@@ -55,6 +57,10 @@ Partial Public Class TFacturaLinea
             End If
             Return True
         Catch ex As Exception
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
+
+            _MsgError = ex.Message
+
             Return False
         End Try
     End Function
