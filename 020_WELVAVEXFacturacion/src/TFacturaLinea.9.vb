@@ -186,6 +186,7 @@ Partial Public Class TFacturaLinea
                 With vjoin10
                     .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
                     .Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("G", "Suc_id"))
+                    .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("G", "Articulo_Id"))
                 End With
                 vq.From(vjoin10)
             End If
