@@ -390,7 +390,7 @@ Public Class TInterface_CXC
                 Throw New Exception(Asiento_Cuentas.MSG_Error)
             End If
 
-            CatalogoContable = New WELVAVEX.InterfazConta.TCatalogoConta(_Transaccion_LDFAS.Conexion, _Transaccion_LDFAS.Conexion)
+            CatalogoContable = New WELVAVEX.InterfazConta.TCatalogoConta(_Transaccion_LDFAS.Conexion, _Transaccion_LDCOM.Conexion)
 
 
             ' The return document is "Suc_Factura-Caja_Factura-Numero_Devolucion". It keeps
