@@ -38,7 +38,7 @@ Public Class TInterfaz_Webtoken
             If LvInsert.Execute() Then
                 Return True
             Else
-                _MsgError = LvInsert.MSG_Error & LvInsert.MSG_Error
+                _MsgError = LvInsert.MSG_Error
                 Return False
             End If
 
