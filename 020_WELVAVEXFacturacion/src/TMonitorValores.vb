@@ -26,7 +26,7 @@ Public Class TMonitorValores
             ' Inner join: a branch with no Monto_Maximo_Acumulado row in Parametro_Sucursal drops
             ' out of the report entirely, whatever it collected.
             Dim JoinParm As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P", True)
-            Dim JoinSegSucxUser As New TJoin(TTipoJoin.LeftJoin, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim JoinSegSucxUser As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
 
             JoinSuc.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             JoinSuc.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
@@ -119,7 +119,7 @@ Public Class TMonitorValores
             Dim JoinSuc As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
             Dim JoinUser As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "U", True)
             Dim JoinParm As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P", True)
-            Dim JoinSegSucxUser As New TJoin(TTipoJoin.LeftJoin, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim JoinSegSucxUser As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
 
             JoinSuc.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             JoinSuc.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
