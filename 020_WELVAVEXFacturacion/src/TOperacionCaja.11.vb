@@ -74,6 +74,7 @@ Partial Public Class TOperacionCaja
                     ' With no subdocument rows there is nothing to report on, so ticket amounts
                     ' are never read.
                     If .RowCount > 0 Then
+                        Dim Reporte As DataTable = TotalesDecimales(_subDoc.Data)
                         ' Left join, so tickets without service detail lines still appear, with
                         ' zero service sums.
                         Dim TicketDetalleServicio As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Left, "Ticket_Detalle_Servicio", "B", True)
@@ -125,6 +126,7 @@ Partial Public Class TOperacionCaja
                             .GroupBy("A", "Cierre_id")
                             .GroupBy("A", "TipoDoc_id")
                             .GroupBy("A", "SubDoc_id")
+                            .GroupBy("A", "Factura_id")
                             .GroupBy("A", "Factura_Articulos")
                             .GroupBy("A", "Factura_Exento")
                             .GroupBy("A", "Factura_Gravado")
@@ -157,7 +159,7 @@ Partial Public Class TOperacionCaja
                                 ' If no tickets exist for the closing, the method still returns
                                 ' True with every total left at zero.
                                 If .RowCount > 0 Then
-                                    For Each pRow As DataRow In _subDoc.Data.Rows
+                                    For Each pRow As DataRow In Reporte.Rows
                                         ' Matches aggregated rows to the report row by SubDoc_id.
                                         ' One subdocument can receive several rows, one per
                                         ' TipoDoc_id.
@@ -195,7 +197,7 @@ Partial Public Class TOperacionCaja
                         ' Clear runs before the report table is added so the result holds only
                         ' this report.
                         Me.Clear()
-                        Me._Data.Tables.Add(_subDoc.Data)
+                        Me._Data.Tables.Add(Reporte)
                         Return True
                     Else
                         Me._Eof = True
@@ -214,6 +216,17 @@ Partial Public Class TOperacionCaja
             Me._MsgError = ex.Message
             Return False
         End Try
+    End Function
+
+    Private Shared Function TotalesDecimales(pTabla As DataTable) As DataTable
+        Dim pCopia As DataTable = pTabla.Clone()
+        For Each pCol As DataColumn In pCopia.Columns
+            If pCol.ColumnName.StartsWith("Total") Then pCol.DataType = GetType(Decimal)
+        Next
+        For Each pFila As DataRow In pTabla.Rows
+            pCopia.ImportRow(pFila)
+        Next
+        Return pCopia
     End Function
 
     ''' <summary>
