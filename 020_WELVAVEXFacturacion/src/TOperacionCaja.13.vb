@@ -154,7 +154,7 @@ Partial Public Class TOperacionCaja
     End Function
 
     ''' <summary>
-    ''' Builds one Tipo/Monto row per receipt from its payments in CXC_Recibo_Pago. Company comes
+    ''' Builds one Tipo/Monto row per payment of each receipt in CXC_Recibo_Pago. Company comes
     ''' from pCadenaID, while branch and register come from the loaded closing. Each receipt row
     ''' must have an ID column.
     ''' </summary>
@@ -181,13 +181,15 @@ Partial Public Class TOperacionCaja
                 Cmd.Where(New TField("Recibo_Id"), Iguales, New TValue(RowR("ID")))
 
                 If Cmd.Open Then
-                    ' Only the first payment row of each receipt is taken. Receipts with no
+                    ' Every payment row of each receipt is taken. Receipts with no
                     ' payment rows, or whose query fails, are skipped without an error.
                     If Cmd.RowCount > 0 Then
-                        Dr = Dt.NewRow
-                        Dr.Item("Tipo") = Cmd.Data.Rows(0).Item("Tipo_Id")
-                        Dr.Item("Monto") = Cmd.Data.Rows(0).Item("Pago_Total")
-                        Dt.Rows.Add(Dr)
+                        For Each RowP As Data.DataRow In Cmd.Data.Rows
+                            Dr = Dt.NewRow
+                            Dr.Item("Tipo") = RowP.Item("Tipo_Id")
+                            Dr.Item("Monto") = RowP.Item("Pago_Total")
+                            Dt.Rows.Add(Dr)
+                        Next
                     End If
                 End If
                 ' Cleared at the end of every pass so the next receipt's query does not carry this
