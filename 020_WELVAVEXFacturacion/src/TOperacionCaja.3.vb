@@ -74,6 +74,7 @@ Partial Public Class TOperacionCaja
                 _MsgError = lQuery.MSG_Error
                 Return False
             End If
+            Return True
         Catch ex As Exception
             Save_Msg(ex.Message, ex.Source)
             _MsgError = ex.Message
@@ -210,7 +211,7 @@ Partial Public Class TOperacionCaja
             lUpdate.SetValue("Cierre_Retiro", New TField("", "Case when " & _Cols.Retiro.ToString & " > Cierre_Retiro then " & _Cols.Retiro.ToString & " Else Cierre_Retiro End"))
             ' The opening amount is written only while the stored value is 0 or less. Once it is
             ' set, later withdrawals keep it.
-            lUpdate.SetValue("Cierre_Retiro_Monto_Apertura", New TField("", "Case when Cierre_Retiro_Monto_Apertura > 0 then Cierre_Retiro_Monto_Apertura else " & _Cols.Cierre_Retiro_Monto_Apertura.ToString & " End"))
+            lUpdate.SetValue("Cierre_Retiro_Monto_Apertura", New TField("", "Case when Cierre_Retiro_Monto_Apertura > 0 then Cierre_Retiro_Monto_Apertura else " & _Cols.Cierre_Retiro_Monto_Apertura.ToString(System.Globalization.CultureInfo.InvariantCulture) & " End"))
             lUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             lUpdate.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
             lUpdate.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
@@ -260,6 +261,10 @@ Partial Public Class TOperacionCaja
             ' shortages are charged and supply the tolerated maximum.
             If lParam_Empresa.Load(_Cols.Emp_id) Then
                 lRegParamEmpresa = lParam_Empresa.Param
+            Else
+                _MsgError = "No se pudieron cargar los parámetros de la empresa"
+                Save_Msg(_MsgError, "CerrarOperacion_Faltante")
+                Return False
             End If
             _Transaccion.BeginTransaction()
             If lRegParamEmpresa.Se_Cobran_Faltantes_Caja Then
