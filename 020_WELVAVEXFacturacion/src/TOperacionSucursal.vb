@@ -437,6 +437,7 @@ Public Class TOperacionSucursal
                 If pQry.Execute Then
                     Return True
                 Else
+                    _MsgError = pQry.MSG_Error
                     Return False
                 End If
             Else
@@ -606,6 +607,7 @@ Public Class TOperacionSucursal
             pQry.Where(New AccesoDatos.TField("Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_id))
             pQry.Where(New AccesoDatos.TField("Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_id))
             pQry.Where(New AccesoDatos.TField("Detalle_Tipo_Entidad"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("SUC"))
+            pQry.Where(New AccesoDatos.TField("Operacion_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Operacion_id))
             pQry.Where(New AccesoDatos.TField("Detalle_Tipo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("Fac"))
 
             If pQry.Execute Then
@@ -623,7 +625,7 @@ Public Class TOperacionSucursal
 
     ''' <summary>
     ''' Replaces the opening receipt number with the current highest receipt id. The rows are
-    ''' matched by branch, entity "SUC" and type "Rec". The literals must match the ones written by
+    ''' matched by branch, session, entity "SUC" and type "Rec". The literals must match the ones written by
     ''' InsertDetalle.
     ''' </summary>
     Private Function CerrarDetalleRec() As Boolean
@@ -636,6 +638,7 @@ Public Class TOperacionSucursal
             pQry.Where(New AccesoDatos.TField("Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_id))
             pQry.Where(New AccesoDatos.TField("Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_id))
             pQry.Where(New AccesoDatos.TField("Detalle_Tipo_Entidad"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("SUC"))
+            pQry.Where(New AccesoDatos.TField("Operacion_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Operacion_id))
             pQry.Where(New AccesoDatos.TField("Detalle_Tipo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("Rec"))
 
             If pQry.Execute Then
