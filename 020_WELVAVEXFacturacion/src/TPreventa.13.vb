@@ -93,7 +93,7 @@ Partial Public Class TPreventa
             Sql.Selected(New TField("A", "Parentesco_Nombre"))
             Sql.Selected(New TField("A", "Convenio_OC_Numero"))
             Sql.Selected(New TField("A", "Convenio_OC_Monto"))
-            Sql.Selected(New TField("A", "Convenio_Porc_Copago"))
+            Sql.Selected(New TField("A", "Convenio_Monto_Copago"))
             Sql.Selected(New TField("A", "Convenio_Monto_Cliente"))
             Sql.Selected(New TField("A", "Convenio_Cantidad_Cuotas"))
             Sql.Selected(New TField("A", "Convenio_Afiliado_Id_Titular"))
