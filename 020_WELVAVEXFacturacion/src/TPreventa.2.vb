@@ -88,7 +88,7 @@ Partial Public Class TPreventa
             End If
 
             If Q1.RowCount > 0 Then
-                _Eof = U1.RowCount <= 0
+                _Eof = Q1.RowCount <= 0
                 Me.Clear()
                 Me._Data.Tables.Add(Q1.Data)
                 _MsgError = ""
@@ -173,7 +173,7 @@ Partial Public Class TPreventa
             End If
 
             If Q1.RowCount > 0 Then
-                _Eof = U1.RowCount <= 0
+                _Eof = Q1.RowCount <= 0
                 Me.Clear()
                 Me._Data.Tables.Add(Q1.Data)
                 _MsgError = ""
@@ -259,7 +259,7 @@ Partial Public Class TPreventa
             End If
 
             If Q1.RowCount > 0 Then
-                _Eof = U1.RowCount <= 0
+                _Eof = Q1.RowCount <= 0
                 Me.Clear()
                 Me._Data.Tables.Add(Q1.Data)
                 _MsgError = ""
@@ -299,6 +299,7 @@ Partial Public Class TPreventa
                 Throw New Exception(SP.MSG_Error)
             End If
             SP.Data.TableName = "Cosecutivo"
+            If _Data.Tables.Contains("Cosecutivo") Then _Data.Tables.Remove("Cosecutivo")
             _Data.Tables.Add(SP.Data)
 
             Return CInt(SP.Data.Rows(0)("Valor"))
