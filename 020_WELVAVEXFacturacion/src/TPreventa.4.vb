@@ -77,6 +77,7 @@ Partial Public Class TPreventa
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            Resultado = False
         End Try
         Return Resultado
     End Function
@@ -192,7 +193,13 @@ Partial Public Class TPreventa
                     _Data.Tables.Add(Cmd.Data)
                     ' Tipo_Id is set before the detail and service tables are loaded into _Data.
                     _Cols.Tipo_Id = 1
-                    _Data.Tables.Add(Determinar_Detalle())
+                    _MsgError = ""
+                    Dim Detalle As DataTable = Determinar_Detalle()
+                    If Detalle IsNot Nothing Then
+                        _Data.Tables.Add(Detalle)
+                    ElseIf _MsgError <> "" Then
+                        Throw New Exception(_MsgError)
+                    End If
                     _Data.Tables.Add(Determinar_Detalle_Servicio())
                     Return True
                 Else
