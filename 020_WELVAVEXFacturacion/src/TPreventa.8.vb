@@ -119,6 +119,7 @@ Partial Public Class TPreventa
             End If
 
         Catch ex As Exception
+            _MsgError = ex.Message
             Return False
         End Try
 
@@ -143,7 +144,7 @@ Partial Public Class TPreventa
 
             ' Must come before the delete below, because the reversal reads the very lines that
             ' delete removes.
-            Call ReversaComprometido()
+            If Not ReversaComprometido() Then Return False
 
             _Query.Clear()
             _Query.Table = "PV_Preventa_Detalle"
