@@ -506,6 +506,7 @@ Partial Public Class TPreventa
                        ByVal pTipoDoc_id As Integer,
                        ByVal pSuc_Id As Integer,
                        ByVal pPreventa_Id As Long) As Boolean
+        Dim bTransaccion As Boolean = False
         Try
             ' Consulta_Estado works on the keys held in _Cols, so they must be loaded before
             ' the state is checked.
@@ -529,6 +530,8 @@ Partial Public Class TPreventa
             If iEstado = -1 Then
                 Throw New Exception("La preventa no se pudo anular ya que hubo un error al consultarla, verifique registro de mensajes de error.")
             End If
+            Me._Transaccion.BeginTransaction()
+            bTransaccion = True
             Dim UP As WELVAVEX.AccesoDatos.TUpdate = New WELVAVEX.AccesoDatos.TUpdate(Me._Transaccion.Conexion)
 
             With UP
@@ -551,11 +554,13 @@ Partial Public Class TPreventa
                         Me._Suc_Id = pSuc_Id
                         ' Narrows a Long to Integer. An id above 2,147,483,647 (for example
                         ' 2,147,483,648) throws OverflowException, so Anular returns False
-                        ' even though the state has already been updated.
+                        ' and the state update is rolled back.
                         Me._Preventa_Id = CInt(pPreventa_Id)
                         If Me.ReversaComprometido Then
+                            Me._Transaccion.Commit()
                             Return True
                         End If
+                        Throw New Exception(Me._MsgError)
                     Else
                         ' Reached when Execute succeeds but changes nothing, for example when
                         ' the keys match no row.
@@ -567,6 +572,9 @@ Partial Public Class TPreventa
             End With
         Catch ex As Exception
             Me._MsgError = "Preventa Anular: " & ex.Message
+            If bTransaccion Then
+                Me._Transaccion.RollBack()
+            End If
             Return False
         End Try
 
