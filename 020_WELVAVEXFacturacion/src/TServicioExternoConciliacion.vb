@@ -57,6 +57,10 @@ Public Class TServicioExternoConciliacion
 
                 If .Execute() Then
                     Return True
+                Else
+                    MENSAJES.Save_Msg(Me, .MSG_Error, "Insert")
+                    Me._MsgError = .MSG_Error
+                    Return False
                 End If
             End With
 
@@ -238,7 +242,9 @@ Public Class TServicioExternoConciliacion
                 Try
                     bulkCopy.WriteToServer(pDtServicioExterno)
                 Catch ex As Exception
-                    Console.WriteLine(ex.Message)
+                    MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+                    Me._MsgError = ex.Message
+                    Return False
                 End Try
             End Using
 
@@ -354,7 +360,7 @@ Public Class TServicioExternoConciliacion
                     .Where(New TField("", "Substring(A.NumAutorizacion, 1, CharIndex('|', A.NumAutorizacion) - 1)"), , New TField("B", "Conciliacion_Trans_Proveedor"))
                 Else
                     .Where(New TField("A", "Recibo_Servicio_Externo"), OperadoresFiltros.Distinto, New TValue(0))
-                    .Where(New TField("A", "Recibo_Servicio_Externo"), , New TField("B", "Recibo_Servicio_Externo"))
+                    .Where(New TField("A", "Recibo_Servicio_Externo"), , New TField("B", "Factura_Servicio_Externo"))
                 End If
                 .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
                 .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
@@ -388,6 +394,9 @@ Public Class TServicioExternoConciliacion
                 ' applies one of them with no defined choice. Keys must therefore be unique
                 ' per company.
                 .Where(New TField("S", "Emp_Id"), , New TField("T", "Empresa"))
+                .Where(New TField("S", "Autorizador_Id"), , New TValue(pParam.Autorizador))
+                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
+                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
 
                 ' Must use the same key as the filters in the three queries above: the
                 ' authorization prefix for authorizer 13, and the external invoice number
@@ -830,6 +839,7 @@ Public Class TServicioExternoConciliacion
             _Cols.Conciliacion_Recibo = .Item("Conciliacion_Recibo")
             _Cols.Conciliacion_Trans_Proveedor = .Item("Conciliacion_Trans_Proveedor")
             _Cols.Conciliacion_Factura_Autorizador = .Item("Conciliacion_Factura_Autorizador")
+            _Cols.Factura_Servicio_Externo = .Item("Factura_Servicio_Externo")
         End With
     End Sub
 
