@@ -84,9 +84,10 @@ Partial Public Class TFactura
                         ' removed here.
                         _Data.Tables.Add(MQC.Data)
                     Else
-                        ' A changed queue with no rows is reported as a failure (False), not
-                        ' as an empty list.
-                        Throw New Exception("No hay valores de despacho")
+                        ' A changed queue with no rows is returned as an empty list, and the
+                        ' control date is kept so the next check sees no change.
+                        _Data.Tables.Add(MQC.Data)
+                        If MQ.RowCount > 0 Then _Cols.Fecha = MQ.Data.Rows(0).Item("Fecha_Act")
                     End If
                 Else
                     Throw New Exception(MQC.MSG_Error)
@@ -144,9 +145,9 @@ Partial Public Class TFactura
             If MQ.Open Then
                 Return MQ.RowCount > 0
             Else
-                ' A failed query also returns False and leaves _MsgError unchanged, so False
+                ' A failed query also returns False and sets _MsgError, so False
                 ' alone does not mean nothing is pending.
-                Return False
+                Throw New Exception(MQ.MSG_Error)
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Consultar_Factura_Si_TieneVale")
