@@ -349,10 +349,10 @@ Partial Public Class TFactura
 
             Else
                 'Grabado el mensaje de error (logs)
-                Save_Msg(Me, Q_D.MSG_Error, "List_Fact_For_Devolucion")
+                Save_Msg(Me, Q_U.MSG_Error, "List_Fact_For_Devolucion")
 
                 'Pasando el mensaje de error
-                _MsgError = Q_D.MSG_Error
+                _MsgError = Q_U.MSG_Error
                 Return False
 
             End If
