@@ -33,11 +33,11 @@ Public Class TParametro_FE
     Private _TransaccionLDCOM As TTransaction
 
     ''' <summary>
-    ''' Commands use pConexion, while the transaction in Save is opened on pConexionLDCOM.
+    ''' Commands and the transaction in Save both use pConexion.
     ''' </summary>
     Public Sub New(ByVal pConexion As Acceso_Generico, ByVal pConexionLDCOM As Acceso_Generico)
         _Conexion = pConexion
-        _TransaccionLDCOM = New TTransaction(pConexionLDCOM)
+        _TransaccionLDCOM = New TTransaction(pConexion)
         _Cols = New TRegParametroFE
         _MsgError = ""
     End Sub
@@ -64,9 +64,10 @@ Public Class TParametro_FE
             loSql.Selected(New TField("A", "Valor"))
             loSql.From(New TFrom("Parametro", "A", True))
             loSql.Where(New TField("A", "IdEmisor"), OperadoresFiltros.opIgual, New TValue(pEmisor))
+            loSql.OrdenBy(New TField("A", "Id"))
             If loSql.Open() Then
-                ' Returns True even when the issuer has no rows, and then Col keeps whatever
-                ' it held before this call.
+                ' Returns True even when the issuer has no rows, and then Col is reset to a
+                ' new, empty record.
                 Load(loSql.Data)
                 Return True
             Else
@@ -153,8 +154,13 @@ Public Class TParametro_FE
     ''' writes them: row 0 is Id 2, row 1 is Id 3, and so on up to row 14, which is Id 27.
     ''' </summary>
     Private Sub Load(ByVal pData As DataTable)
-        ' With 1 to 14 rows the row indexer throws after the earlier fields were already
-        ' overwritten; Load(pEmisor) catches this and returns False.
+        ' With 1 to 14 rows an exception is raised before any field is changed; Load(pEmisor)
+        ' catches this and returns False. With no rows Col is reset.
+        If pData.Rows.Count > 0 AndAlso pData.Rows.Count < 15 Then
+            Throw New Exception("Faltan parámetros del emisor.")
+        ElseIf pData.Rows.Count = 0 Then
+            _Cols = New TRegParametroFE
+        End If
         If pData.Rows.Count > 0 Then
             _Cols.FechaResolucion = pData.Rows(0)("Valor") 'seccion de autorizacion, fecha de resolucion
             _Cols.TextoFactura = pData.Rows(1)("Valor") 'texto por imprimir en facturas
@@ -294,9 +300,9 @@ Public Class TProvincia_FE
             loSql.Where(New TField("IdProvincia"), OperadoresFiltros.opIgual, New TValue(_Cols.IdProvincia))
             If loSql.Open() Then
                 If loSql.RowCount > 0 Then
-                    ' Each call adds another table to _Data, and Record_Load reads only
-                    ' Tables(0). _Data must be empty before this call for the row just fetched
-                    ' to end up in Col.
+                    ' _Data is cleared first because Record_Load reads only Tables(0), so the
+                    ' row just fetched ends up in Col.
+                    _Data.Tables.Clear()
                     _Data.Tables.Add(loSql.Data)
                     Record_Load()
                     Return True
@@ -327,6 +333,11 @@ Public Class TProvincia_FE
             ' method because it expects an IdProvincia column.
             loSql.Selected(New TField("A", "IdProvincia", "Id"))
             loSql.Selected(New TField("A", "Descripcion", "Descripcion"))
+            If Param.TipoFiltro = TParam.Nombre Then
+                loSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+            ElseIf Param.TipoFiltro = TParam.Id Then
+                loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+            End If
             loSql.From(New TFrom("Provincia", "A", True))
             ' Orders by the column as stored; if it holds text, "10" sorts before "2", unlike
             ' the numeric order in Lista.
