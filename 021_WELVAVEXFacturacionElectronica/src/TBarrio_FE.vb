@@ -142,6 +142,7 @@ Public Class TBarrio_FE
                 .Where(New TField("IdBarrio"), OperadoresFiltros.Igual, New TValue(_Cols.IdBarrio))
                 If .Open Then
                     If .RowCount > 0 Then
+                        _Data.Tables.Clear()
                         _Data.Tables.Add(.Data)
                         Record_Load()
                         Return True
@@ -184,6 +185,7 @@ Public Class TBarrio_FE
                 End If
                 .OrdenBy(New TField("A", "IdBarrio"))
                 If .Open Then
+                    _Data.Tables.Clear()
                     _Data.Tables.Add(.Data)
                     _MsgError = ""
                     ' A successful list clears MSG_Error and Col, so a record loaded earlier is
