@@ -121,6 +121,7 @@ Public Class TCanton_FE
     Try
       Dim cc As New TQuery(_Conexion)
       With cc
+        .Selected(New TField("A", "IdProvincia", "IdProvincia"))
         .Selected(New TField("A", "IdCanton", "IdCanton"))
         .Selected(New TField("A", "Descripcion", "Descripcion"))
         .From(New TFrom("Canton", "A", True))
@@ -129,6 +130,7 @@ Public Class TCanton_FE
 
         If .Open Then
           If .RowCount > 0 Then
+            _Data.Tables.Clear()
             _Data.Tables.Add(.Data)
             Record_Load()
             Return True
@@ -236,6 +238,7 @@ Public Class TCanton_FE
     ' Only the first row of the first table is read, so a table with at least one row must already
     ' be in Data.
     With _Data.Tables(0).Rows(0)      'Primero se carga la fila de datos
+      _Cols.IdProvincia = CInt(.Item("IdProvincia"))
       _Cols.IdCanton = CInt(.Item("IdCanton"))
       _Cols.Descripcion = CStr(.Item("Descripcion"))
     End With
@@ -268,6 +271,7 @@ Public Class TCanton_FE
     Try
       Dim ff As New TQuery(_Conexion)
       With ff
+        .From(New TFrom("Canton", "A", True))
         .Selected(New TField("A", "IdCanton", "Id"))
 
         .Where(New TField("A", "IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
