@@ -145,6 +145,7 @@ Public Class TDistrito_FE
 
             If oSql.Open = True Then
                 If oSql.RowCount > 0 Then
+                    _Data.Tables.Clear()
                     _Data.Tables.Add(oSql.Data)
                     Record_Load()
                     Return True
@@ -249,7 +250,11 @@ Public Class TDistrito_FE
     End Function
 
     Protected Sub Record_Load()
+        Dim lIdProvincia = _Cols.IdProvincia
+        Dim lIdCanton = _Cols.IdCanton
         _Cols.Initialize()
+        _Cols.IdProvincia = lIdProvincia
+        _Cols.IdCanton = lIdCanton
         ' Reads only the first row of the first table in Data, so Data must already hold a table
         ' with at least one row.
         With _Data.Tables(0).Rows(0)
@@ -295,6 +300,7 @@ Public Class TDistrito_FE
             oSql.Where(New TField("A", "IdDistrito"), OperadoresFiltros.igual, New TValue(_Cols.IdDistrito))
             oSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.igual, New TValue(_Cols.IdProvincia))
             oSql.Where(New TField("A", "IdCanton"), OperadoresFiltros.igual, New TValue(_Cols.IdCanton))
+            oSql.From(New TFrom("Distrito", "A", True))
 
             If oSql.Open = True Then
                 Return oSql.RowCount > 0
@@ -303,7 +309,7 @@ Public Class TDistrito_FE
             End If
         Catch ex As Exception
             _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 
