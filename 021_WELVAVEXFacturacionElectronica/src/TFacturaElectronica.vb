@@ -76,6 +76,7 @@ Public Class TFacturaElectronica
                 .ReaderQuotas.MaxNameTableCharCount = "204800000"
             End With
             'Se crea la conexíon de CCF
+            If Not IsNothing(_WS_FE) Then _WS_FE.Abort()
             _WS_FE = New WCF_FE.FacturaElectronicaClient
             _WS_FE.Endpoint.Binding = _Basic
             'ESTO ES NECESARIO MOVER EN WCF, PARA QUE PUEDA PASAR CORRECTAMENTE.
@@ -530,7 +531,8 @@ Public Class TFacturaElectronica
         _Insert.Into("Factura_Folio_Electronico", New TValue(pRespuesta.NumeroConsecutivo))
         _Insert.Into("Factura_Clave_Numerica", New TValue(pRespuesta.Clave))
         _Insert.Table = "FE_Cola_Contingencia_Histo"
-        If _Insert.Execute Then
+        If Not _Insert.Execute Then
+            Throw New Exception("Error al insertar. " & _Insert.MSG_Error)
         End If
 
 
@@ -545,7 +547,8 @@ Public Class TFacturaElectronica
         _Update.SetValue("Cola_MSG_ERROR", New TValue(_MsgError))
         _Update.SetValue("Cola_Ultima_Envio", New TGetDate)
         _Update.Where(New TField("Cola_id"), OperadoresFiltros.Igual, New TValue(pRow("Cola_id")))
-        If _Update.Execute Then
+        If Not _Update.Execute Then
+            Throw New Exception("Error al actualizar. " & _Update.MSG_Error)
         End If
     End Sub
 
@@ -553,7 +556,8 @@ Public Class TFacturaElectronica
         Dim _Delete As New TDelete(_Transaccion.Conexion)
         _Delete.Where(New TField("Cola_id"), OperadoresFiltros.Igual, New TValue(pRow("Cola_id")))
         _Delete.Table = "FE_Cola_Contingencia"
-        If _Delete.Execute Then
+        If Not _Delete.Execute Then
+            Throw New Exception("Error al borrar. " & _Delete.MSG_Error)
         End If
     End Sub
 
@@ -1104,13 +1108,13 @@ Public Class TFacturaElectronica
                                 .IdDetalle = _I,
                                 .IdDetalleImpuesto = _X,
                                 .CodigoImpuesto = _Impuestos("Impuesto_Id").ToString,
-                                .MontoImpuesto = _Detalle("Cantidad") * (_Subtotal * (_Impuestos("Porc_Original") / 100)),
+                                .MontoImpuesto = Math.Abs(_Detalle("Cantidad")) * (_Subtotal * (_Impuestos("Porc_Original") / 100)),
                                 .PorcImpuesto = _Impuestos("Porc_Original"),
                                 .MontoExoneracion = Math.Abs(_Detalle("Cantidad")) * (_Subtotal * (_Impuestos("Porc_Exoneracion") / 100)),
-                                .TipoExonera = IIf(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Tipo")), _Encabezado("Factura_Exonera_Tipo"), ""), ""),
-                                .NumeroDocumento = IIf(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_NumDoc")), _Encabezado("Factura_Exonera_NumDoc"), ""), ""),
-                                .NombreInstitucion = IIf(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Nombre")), _Encabezado("Factura_Exonera_Nombre"), ""), ""),
-                                .FechaEmision = IIf(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Fecha")), _Encabezado("Factura_Exonera_Fecha"), Now), Now),
+                                .TipoExonera = If(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Tipo")), _Encabezado("Factura_Exonera_Tipo"), ""), ""),
+                                .NumeroDocumento = If(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_NumDoc")), _Encabezado("Factura_Exonera_NumDoc"), ""), ""),
+                                .NombreInstitucion = If(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Nombre")), _Encabezado("Factura_Exonera_Nombre"), ""), ""),
+                                .FechaEmision = If(_Impuestos("Porc_Exoneracion") > 0, IIf(Not IsDBNull(_Encabezado("Factura_Exonera_Fecha")), _Encabezado("Factura_Exonera_Fecha"), Now), Now),
                                 .PorcentajeExonera = 0,
                                 .PuntoPorcentualExonera = _Impuestos("Porc_Exoneracion")
                             })
