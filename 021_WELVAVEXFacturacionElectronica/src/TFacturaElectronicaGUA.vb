@@ -136,7 +136,8 @@ Public Class TFacturaElectronicaGUA
                         Me._Transaccion.Commit()
                     Catch ex As Exception
                         Me._Transaccion.RollBack()
-                        ' The text saved is _MsgError from the last step, not ex.Message.
+                        ' The text saved is the exception's message.
+                        _MsgError = ex.Message
                         MENSAJES.Metodos.Save_Msg(Me, _MsgError, "Procesa_Cola_Contingencia")
                     End Try
 
@@ -286,28 +287,28 @@ Public Class TFacturaElectronicaGUA
                         Dim bytesXML As Byte()
 
                         ' The first entry that contains each label is used.
-                        For i = 0 To _RespuestaInfile.Length
+                        For i = 0 To _RespuestaInfile.Length - 1
                             If _RespuestaInfile(i).ToString.Contains("serie:") Then
                                 _pos_serie = i
                                 Exit For
                             End If
                         Next i
 
-                        For i = 0 To _RespuestaInfile.Length
+                        For i = 0 To _RespuestaInfile.Length - 1
                             If _RespuestaInfile(i).ToString.Contains("numero:") Then
                                 _pos_numero = i
                                 Exit For
                             End If
                         Next i
 
-                        For i = 0 To _RespuestaInfile.Length
+                        For i = 0 To _RespuestaInfile.Length - 1
                             If _RespuestaInfile(i).ToString.Contains("uuid:") Then
                                 _pos_uuid = i
                                 Exit For
                             End If
                         Next i
 
-                        For i = 0 To _RespuestaInfile.Length
+                        For i = 0 To _RespuestaInfile.Length - 1
                             If _RespuestaInfile(i).ToString.Contains("xml_certificado") Then
                                 _pos_xml = i
                                 Exit For
