@@ -50,8 +50,8 @@ Public Class TFactura_FE
             ' Takes the text between <DetalleMensaje> and </DetalleMensaje> in the tax authority's
             ' reply. The value 16 is the length of "<DetalleMensaje>", so the text starts just
             ' after the opening tag. The collation makes the tag search case-insensitive. An empty
-            ' reply gives ''.
-            read.Selected(New TField("case when A.XmlMensajeHacienda <> '' then (SUBSTRING(A.XmlMensajeHacienda, (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16), (CHARINDEX('</DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS)) - (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16) )) ELSE '' END MotivoContingencia"))
+            ' reply, or one without both tags in order, gives ''.
+            read.Selected(New TField("case when CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) > 0 AND CHARINDEX('</DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) >= (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16) then (SUBSTRING(A.XmlMensajeHacienda, (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16), (CHARINDEX('</DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS)) - (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16) )) ELSE '' END MotivoContingencia"))
 
             read.Where(New TField("A", "IdEmisor"), OperadoresFiltros.kEigual, New TValue(pEmisor))
 
