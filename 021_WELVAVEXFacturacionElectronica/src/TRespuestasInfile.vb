@@ -276,6 +276,7 @@ Public Class TRespuestasInfileESA
             End Set
         End Property
 
+        <JsonProperty("error")>
         Public Property erro As String
             Get
                 Return _error
