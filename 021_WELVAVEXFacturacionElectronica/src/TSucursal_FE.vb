@@ -67,6 +67,7 @@ Public Class TSucursal_FE
                 If SQL_Str.RowCount > 0 Then
                     ' Record_Load reads the first row of the first table in _Data, so it
                     ' depends on this table being at index 0.
+                    _Data.Tables.Clear()
                     _Data.Tables.Add(SQL_Str.Data)
                     Record_Load()
                     ListKey = True
