@@ -66,8 +66,9 @@ Public Class Tipo_Identificacion_FE
 
             If zQry.Open Then
                 If zQry.RowCount > 0 Then
-                    ' The result is appended to Data, while Record_Load always reads
-                    ' Tables(0).
+                    ' Data is emptied before the result is added, because Record_Load always
+                    ' reads Tables(0).
+                    Me._Data.Tables.Clear()
                     Me._Data.Tables.Add(zQry.Data)
                     Call Record_Load()
                     Return True
