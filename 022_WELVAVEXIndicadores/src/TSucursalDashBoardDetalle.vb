@@ -136,8 +136,8 @@ Public Class TSucursalDashBoardDetalle
 
             cmdGeneric.From(New TFrom("Sucursal_DashBoard_Detalle", "A", True))
             cmdGeneric.Where(New TField("DashBoard_Id"), OperadoresFiltros.Equal, New TValue(Param.Id))
-            ' Sorting uses the column alias Id from the select list, not Detalle_Id.
-            cmdGeneric.OrdenBy("A", "Id", TipoOrden.Ascendente)
+            ' Sorting uses the table column Detalle_Id, not the alias Id from the select list.
+            cmdGeneric.OrdenBy("A", "Detalle_Id", TipoOrden.Ascendente)
             If cmdGeneric.Open Then
                 ' An empty result still returns True. Callers must test _Eof to tell "no
                 ' lines" from a failure.
