@@ -889,7 +889,6 @@ Public Class TCediInterfazMasiva
 
             If PTipo = 4 Then
                 vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.ExpMultiplicacion, New TField("Detalle_Volumen"))), New TValue(0), "Suma"))
-                vQueryTot.GroupBy("", "Detalle_Volumen")
 
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Unidad_Volumen", New TValue(pUnidad_Default))
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Volumen", New TField("D", "Suma"))
@@ -897,7 +896,6 @@ Public Class TCediInterfazMasiva
 
             ElseIf PTipo = TTipo_Unidad_Medida.Peso Then
                 vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.ExpMultiplicacion, New TField("Detalle_Peso"))), New TValue(0), "Suma"))
-                vQueryTot.GroupBy("", "Detalle_Peso")
 
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Unidad_Peso", New TValue(pUnidad_Default))
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Peso", New TField("D", "Suma"))
@@ -924,7 +922,6 @@ Public Class TCediInterfazMasiva
                 .GroupBy("", "CEDI_Id")
                 .GroupBy("", "Pedido_Id")
                 .GroupBy("", "SubPedido_Id")
-                .GroupBy("", "Detalle_Cantidad_Pedida")
             End With
 
             Dim vJoin As New TJoin(TTipoJoin.JoinLeft, vQueryTot, "D")
@@ -1297,7 +1294,7 @@ Public Class TCediInterfazMasiva
             ' SubPedido_Id. Rows are inserted only where B.Emp_Id is null, so an article that
             ' already has a dispatch line for the order is not copied again from
             ' Pedido_Detalle.
-            Dim vJoin As New TJoin(TTipoJoin.JoinDefault, "Inv_Despacho_Detalle", "B", True)
+            Dim vJoin As New TJoin(TTipoJoin.JoinLeft, "Inv_Despacho_Detalle", "B", True)
             With vJoin
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("B", "Suc_Id"))
