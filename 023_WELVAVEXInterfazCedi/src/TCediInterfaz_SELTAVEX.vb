@@ -121,6 +121,7 @@ Public Class TCediInterfaz_SELTAVEX
 
             'Verifica si la orden ya fue procesada
             If Not ObtenerPedidoProcesado() Then
+                If _MsgError <> String.Empty Then Throw New Exception(_MsgError)
                 ' The control row goes in before the detail rows. Any failure throws, so the catch
                 ' rolls back both and no control row is left without its detail.
                 If Not Insertar_Control() Then
@@ -154,6 +155,7 @@ Public Class TCediInterfaz_SELTAVEX
 
             'Verifica si la orden ya fue procesada
             If Not ObtenerPedidoProcesado() Then
+                If _MsgError <> String.Empty Then Throw New Exception(_MsgError)
                 ' Same sequence as Enviar_Control_Pedido, with the return lines written to
                 ' CEFA_SELTAVEX_REC_DEVOLUCION.
                 If Not Insertar_Control() Then
@@ -219,6 +221,9 @@ Public Class TCediInterfaz_SELTAVEX
                 End If
 
                 Qry.Data.TableName = "CEFA_SELTAVEX_CONTROL"
+                If _Data.Tables.Contains("CEFA_SELTAVEX_CONTROL") Then
+                    _Data.Tables.Remove("CEFA_SELTAVEX_CONTROL")
+                End If
                 Me._Data.Tables.Add(Qry.Data)
                 Return True
             Else
@@ -830,6 +835,7 @@ Public Class TCediInterfaz_SELTAVEX
     ''' </summary>
     Private Function ObtenerPedidoProcesado() As Boolean
         Try
+            _MsgError = String.Empty
             'Verifica si la orden ya fue recibida en la base "CEFA_SELTAVEX_CONTROL"
             Dim _DrData = _Cols.Tables("Control").Rows(0)
             Dim _Orden As String = String.Empty
@@ -876,11 +882,11 @@ Public Class TCediInterfaz_SELTAVEX
                         .Where(New TField("REFERENCIA2"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia2")))
                         ' Referencia3 and Referencia4 narrow the match only when the row carries a
                         ' non-empty value in them.
-                        If _DrData("Referencia3") <> "" Then
+                        If Not IsDBNull(_DrData("Referencia3")) AndAlso _DrData("Referencia3").ToString() <> "" Then
                             .Where(New TField("REFERENCIA3"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia3")))
                         End If
 
-                        If _DrData("Referencia4") <> "" Then
+                        If Not IsDBNull(_DrData("Referencia4")) AndAlso _DrData("Referencia4").ToString() <> "" Then
                             .Where(New TField("REFERENCIA4"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia4")))
                         End If
 
