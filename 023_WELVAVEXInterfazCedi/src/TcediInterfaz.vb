@@ -314,6 +314,7 @@ Public Class TCediInterfaz
                 ' The table is added even when empty, so callers always find
                 ' LORLEREN_SELTAVEX_CONTROL in _Data with its column layout.
                 _Lsql.Data.TableName = "LORLEREN_SELTAVEX_CONTROL"
+                If _Data.Tables.Contains("LORLEREN_SELTAVEX_CONTROL") Then _Data.Tables.Remove("LORLEREN_SELTAVEX_CONTROL")
                 _Data.Tables.Add(_Lsql.Data)
                 'Retornar 
                 Return True
@@ -514,7 +515,7 @@ Public Class TCediInterfaz
                     ' and holds text. Otherwise every control row matching Tipo, Referencia1 and
                     ' Referencia2 is removed.
                     If pDrControl.Table.Columns.Contains("Referencia3") Then
-                        If Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
+                        If Not IsDBNull(pDrControl("Referencia3")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
                             .Where(New TField("Referencia3"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia3")))
                         End If
                     End If
@@ -537,7 +538,7 @@ Public Class TCediInterfaz
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message()
-            _Transaccion_Interfaz.RollBack()
+            If _Transaccion_Interfaz IsNot Nothing Then _Transaccion_Interfaz.RollBack()
             Return False
         End Try
     End Function
@@ -1026,7 +1027,7 @@ Public Class TCediInterfaz
                 .Where(New TField("Numero_Entrega"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia2")))
                 .Where(New TField("ID_Farmacia"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia1")))
                 If pDrControl.Table.Columns.Contains("Referencia3") Then
-                    If Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
+                    If Not IsDBNull(pDrControl("Referencia3")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
                         .Where(New TField("Numero_Solicitud"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia3")))
                     End If
                 End If
@@ -1109,8 +1110,11 @@ Public Class TCediInterfaz
             ' Tipo is set after the credentials are attached to the document, so every request
             ' carries the current action number.
             _Doc.Credenciales.Tipo = CInt(pTipo.ToString)
-            _Doc.Credenciales.User_LDCOM = "usuario_api"
-            _Doc.Credenciales.Password_LDCOM = "PASSWORD_PLACEHOLDER"
+            ' The built-in API user applies only when the caller gave none.
+            If String.IsNullOrEmpty(_Doc.Credenciales.User_LDCOM) Then
+                _Doc.Credenciales.User_LDCOM = "usuario_api"
+                _Doc.Credenciales.Password_LDCOM = "PASSWORD_PLACEHOLDER"
+            End If
 
             ' Table names must match the names given by the GenerarTabla* functions exactly; a
             ' table with another name, or with no rows, is left out of the body. Newtonsoft
@@ -1194,7 +1198,7 @@ Public Class TCediInterfaz
                 .Method = _Metodo
             End With
 
-            Dim _Codigo As New Text.ASCIIEncoding
+            Dim _Codigo As New Text.UTF8Encoding(False)
             Dim _Bytes As Byte() = _Codigo.GetBytes(_Cuerpo)
             ' The body must be fully written and the request stream closed before GetResponse
             ' sends the request.
@@ -1227,7 +1231,11 @@ Public Class TCediInterfaz
             ' Response is Nothing when no HTTP reply arrived, such as a failed connection or a
             ' timeout; the generic message is used then.
             If webex.Response IsNot Nothing Then
-                _SrError = New IO.StreamReader(webex.Response.GetResponseStream()).ReadToEnd()
+                Using _RespErr As System.Net.WebResponse = webex.Response
+                    Using _SrErr As New IO.StreamReader(_RespErr.GetResponseStream())
+                        _SrError = _SrErr.ReadToEnd()
+                    End Using
+                End Using
             End If
             If Not String.IsNullOrEmpty(_SrError) Then
                 Dim respErr As DocumentoResponse = Newtonsoft.Json.JsonConvert.DeserializeObject(_SrError, GetType(DocumentoResponse))
