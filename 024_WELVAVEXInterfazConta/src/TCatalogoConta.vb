@@ -571,8 +571,8 @@ Public Class TCatalogoConta
                             ' only, so the whole file is taken as one company and chain. An empty
                             ' table or a non-numeric value throws here, and the outer Catch then
                             ' drops the temp table.
-                            lQueyr.Where(New TField("A", "Padre"), OperadoresFiltros.Exists, New TField("Select Cuenta From " & TempTable & " with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ""))
-                            lQueyr.Where(New TField("A", "Padre"), OperadoresFiltros.Exists, New TField("Select Cuenta From SAP_Catalogo with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ""))
+                            lQueyr.Where(New TField("", "CASE WHEN A.Padre IN (Select Cuenta From " & TempTable & " with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ") THEN 1 ELSE 0 END"), OperadoresFiltros.Igual, New TValue(0))
+                            lQueyr.Where(New TField("", "CASE WHEN A.Padre IN (Select Cuenta From SAP_Catalogo with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ") THEN 1 ELSE 0 END"), OperadoresFiltros.Igual, New TValue(0))
                             lQueyr.Where(New TField("A", "Padre"), OperadoresFiltros.Distinto, New TValue("0"))
                             If Not lQueyr.Open Then
                                 Throw New Exception(lQueyr.MSG_Error)
@@ -813,8 +813,9 @@ Public Class TCatalogoConta
             lQueyr.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena))
             lQueyr.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(_Cols.ID))
             If lQueyr.Open Then
-                ' Record_Load_Tipos reads Tables(0), so it sees this result only when _Data was
-                ' empty before the call.
+                ' Record_Load_Tipos reads Tables(0), so _Data is cleared before this result is
+                ' added.
+                Clear()
                 _Data.Tables.Add(lQueyr.Data)
                 Record_Load_Tipos()
                 Return True
@@ -1020,7 +1021,7 @@ Public Class TCatalogoConta
             lQuery.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
             ' Accounts are kept only when they pass the Exists filter against the Padres values
             ' selected by lQueryH for the same company and chain.
-            lQuery.Where(New TField("A", "Cuenta"), OperadoresFiltros.Exists, Nothing, lQueryH)
+            lQuery.Where(New TField("A", "ID"), OperadoresFiltros.Exists, Nothing, lQueryH)
             ' The search text is matched against code and name concatenated, so one term can hit
             ' either.
             lQuery.Where(New TField("A", "Cuenta + Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
@@ -1108,7 +1109,11 @@ Public Class TCatalogoConta
     End Sub
 
     Public Sub Record_Load_Tipos()
+        Dim lEmpresa = _Cols.Empresa
+        Dim lCadena = _Cols.Cadena
         _Cols.Initialize()
+        _Cols.Empresa = lEmpresa
+        _Cols.Cadena = lCadena
         ' Reads only the first row. An empty result throws here, and ListKey_Tipos_Ajuste_SAP
         ' turns that into False.
         Dim Fila As DataRow = _Data.Tables(0).Rows(0)
