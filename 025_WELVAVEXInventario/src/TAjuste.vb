@@ -88,6 +88,7 @@ Public Class TAjuste : Inherits TManagerTable
             Dim dr As DataRow
             Dim qUpdate As TUpdate
             Dim vEstado As String
+            _Transaccion.BeginTransaction()
 
             ' Expects a loaded "Encabezado" table. The key for every following step comes from its
             ' first row.
@@ -111,8 +112,8 @@ Public Class TAjuste : Inherits TManagerTable
                 If BorrarDetalle() Then
 
                     If Not Insertar_Detalle() Then
-                        ' Returns False here, with the message left by Insertar_Detalle.
-                        Exit Function
+                        ' The message left by Insertar_Detalle is carried to the rollback below.
+                        Throw New Exception(_MsgError)
                     End If
 
                     If Not Insertar_Detalle_Composicion(dr, False) Then
@@ -143,21 +144,25 @@ Public Class TAjuste : Inherits TManagerTable
                         .Where(New TField("Ajuste_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ajuste_Id))
 
                         If .Execute() Then
+                            _Transaccion.Commit()
                             Modify = True
                         Else
                             Save_Msg(Me, qUpdate.MSG_Error, "Modify")
                             _MsgError = qUpdate.MSG_Error
+                            _Transaccion.RollBack()
                             Modify = False
                         End If
                     End With
                 Else
                     _MsgError = "No hay Encabezado"
+                    _Transaccion.RollBack()
                     Modify = False
                 End If
             End If
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Modify")
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
 
@@ -345,12 +350,13 @@ Public Class TAjuste : Inherits TManagerTable
                 .Where(New TField("D", "Bodega_ID"), OperadoresFiltros.Igual, New TValue(pBodegaId))
                 .Where(New TField("D", "Ajuste_ID"), OperadoresFiltros.Igual, New TValue(pAjuste))
 
-                ' Composition rows match the detail by company, branch, article and adjustment. AP
+                ' Composition rows match the detail by company, branch, warehouse, article and adjustment. AP
                 ' resolves the component article, and its name and code come back as
                 ' Articulo_Primario and Primario_Codigo_Principal.
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
                 .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
+                .Where(New TField("D", "Bodega_Id"), OperadoresFiltros.Igual, New TField("C", "Bodega_Id"))
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("AC", "Emp_Id"))
                 .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AC", "Articulo_Id"))
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("AP", "Emp_Id"))
@@ -585,6 +591,7 @@ Public Class TAjuste : Inherits TManagerTable
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("Ajuste_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ajuste_Id))
                 .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
                 If .Execute Then
                     .Clear()
                     .Table = "Ajuste_Produccion_Detalle_Composicion_Lote"
@@ -611,6 +618,10 @@ Public Class TAjuste : Inherits TManagerTable
                         _MsgError = qDelete_Det_Comp.MSG_Error
                         BorrarDetalle = False
                     End If
+                Else
+                    Save_Msg(Me, qDelete_Det_Comp.MSG_Error, "BorrarDetalle")
+                    _MsgError = qDelete_Det_Comp.MSG_Error
+                    BorrarDetalle = False
                 End If
             End With
         Catch ex As Exception
@@ -922,7 +933,11 @@ Public Class TAjuste : Inherits TManagerTable
                                 .Documento_Tipo = "AJP"
                                 .Operacion = TTipo_Operacion.Ingreso
                                 .Usuario_Id_Aplica = _Cols.Usuario_Aplica
-                                qColaInventario.Insert()
+                                If Not qColaInventario.Insert() Then
+                                    _MsgError = qColaInventario.MSG_Error
+                                    Insertar_Detalle_Cola = False
+                                    Exit Function
+                                End If
                             End With
                             vDetalleId = vDetalleId + 1
                             _MsgError = ""
@@ -945,10 +960,10 @@ Public Class TAjuste : Inherits TManagerTable
                 .Col.Ajuste_Id = _Cols.Ajuste_Id
                 .Col.Emp_Id = _Cols.Emp_Id
                 .Col.Suc_Id = _Cols.Suc_Id
-                ' A failed composition insert keeps its message but does not stop the apply. A
-                ' failed lot insert does stop it.
+                ' A failed composition or lot insert keeps its message and stops the apply.
                 If Not .Insert_DS(_Data, Nothing, False) Then
                     _MsgError = .MSG_Error
+                    Return (False)
                 End If
                 ' Bodega_Id is assigned only here, after the composition insert and before the lot
                 ' insert.
@@ -964,7 +979,9 @@ Public Class TAjuste : Inherits TManagerTable
             ' are written, because both methods read those rows back from the database by article
             ' and adjustment.
             For Each dr_Detalle In _Data.Tables("Detalle").Rows
-                DecrementarComponentes(dr_Detalle)
+                If Not DecrementarComponentes(dr_Detalle) Then
+                    Return (False)
+                End If
                 DecrementarComponentes_Lotes(dr_Detalle)
             Next
 
@@ -1006,16 +1023,20 @@ Public Class TAjuste : Inherits TManagerTable
                             .Documento_id = _Cols.Ajuste_Id
                             .Documento_Tipo = "AJP"
                             .Usuario_Id_Aplica = _Cols.Usuario_Aplica
-                            qColaInventario.Insert()
+                            If Not qColaInventario.Insert() Then
+                                Throw New Exception(qColaInventario.MSG_Error)
+                            End If
                         Next
                     End With
                 End If
 
             End With
-
+            Return True
         Catch ex As Exception
-            ' Errors here are only logged. The apply continues with the next detail line.
+            ' Errors here are logged and stop the apply.
             Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
+            Return False
         End Try
 
     End Function
@@ -1033,6 +1054,7 @@ Public Class TAjuste : Inherits TManagerTable
                 .Selected(New TField("A", "Lote_Fecha_Vencimiento"))
                 .From(New TFrom("Ajuste_Produccion_Detalle_Composicion_Lote", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pDr("Articulo_Id")))
                 .Where(New TField("A", "Ajuste_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ajuste_Id))
