@@ -836,13 +836,21 @@ Public Class TAjusteCosto
     ''' set is inserted again, so Detalle_Id is renumbered from 1 on every save.
     ''' </summary>
     Private Function modificarDetalle() As Boolean
+        Dim intrans As Boolean = False
         Try
+            Me._Transaccion.BeginTransaction()
+            intrans = True
 
-            If Me.EliminarDetalle() Then
-                Return Me.InsertarDetalle()
+            If Me.EliminarDetalle() AndAlso Me.InsertarDetalle() Then
+                Me._Transaccion.Commit()
+                intrans = False
+                Return True
             End If
+            Me._Transaccion.RollBack()
+            intrans = False
             Return False
         Catch ex As Exception
+            If intrans Then Me._Transaccion.RollBack()
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
             Return False
