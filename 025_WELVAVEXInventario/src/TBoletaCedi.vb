@@ -213,7 +213,7 @@ Public Class TBoletaCEDI
 				del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 				del.Where(New TField("Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
 				If Not del.Execute Then
-					Throw New Exception(_MsgError)
+					Throw New Exception(del.MSG_Error)
 				End If
 			End If
 			' After the rows are deleted, the counts linked to this ticket are reloaded and their
