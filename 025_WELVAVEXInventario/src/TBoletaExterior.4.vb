@@ -248,8 +248,8 @@ Partial Public Class TBoletaExterior
         _Sql.Where(New TField("B", "Calculo_Id"), OperadoresFiltros.Igual, New TField("A", "Calculo_Id"))
 
         If _Sql.Open Then
-            ' When no row matches, it still returns True, but _Eof and _Data keep whatever the
-            ' last call left. Callers should not read _Eof as "not found" here.
+            ' When no row matches, it still returns True, with _Eof set to True and _Data
+            ' cleared, so callers read _Eof as "not found" here.
             If _Sql.RowCount > 0 Then
                 _Eof = False
                 Me.Clear()
@@ -259,6 +259,9 @@ Partial Public Class TBoletaExterior
                 _Data.Tables.Add(_Sql.Data)
                 Me.LlenarDetalleBoletaExt(True)
                 Me.LlenarDetalleBoletaLotesExt(True)
+            Else
+                _Eof = True
+                Me.Clear()
             End If
             Return True
         Else
