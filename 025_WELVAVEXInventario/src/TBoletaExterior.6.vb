@@ -168,6 +168,8 @@ Partial Public Class TBoletaExterior
             End With
         Catch Ex As Exception
             Save_Msg(Me, Ex.Message, Ex.Source)
+            _MsgError = Ex.Message
+            Return False
         End Try
     End Function
 
@@ -318,7 +320,11 @@ Partial Public Class TBoletaExterior
             _ColsDetalle.Porc_Descuento = .Item("Detalle_Por_Descuento")
             ' Descuento is stored per unit. For example, Detalle_Descuento 30 over
             ' Detalle_Cantidad 10 gives 3.
-            _ColsDetalle.Descuento = .Item("Detalle_Descuento") / .Item("Detalle_Cantidad")
+            If .Item("Detalle_Cantidad") <> 0 Then
+                _ColsDetalle.Descuento = .Item("Detalle_Descuento") / .Item("Detalle_Cantidad")
+            Else
+                _ColsDetalle.Descuento = 0
+            End If
 
             ' The net unit cost equals the gross unit cost, and tax is zero. The discount shows
             ' only in SubTotal_Neto.
