@@ -73,9 +73,11 @@ Partial Public Class TBoletaExterior
     Private Function Cargar_Moneda() As Boolean
         'Carga Parametros Empresa
         Dim objParEmp As New Welvavex.Parametros.TParametrosEmpresa(_Transaccion.Conexion)
-        If objParEmp.Load(_Cols.Emp_Id) Then _ParamEmpresa = objParEmp.Param
+        Dim _Cargado As Boolean = objParEmp.Load(_Cols.Emp_Id)
+        If _Cargado Then _ParamEmpresa = objParEmp.Param
         _Moneda_Tipo_Cambio = New TMonedaCambio(_Transaccion.Conexion)
         _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar)
+        Return _Cargado
     End Function
 
     ''' <summary>
@@ -153,9 +155,9 @@ Partial Public Class TBoletaExterior
             join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' The lot table is matched by receipt and article, not by Detalle_Id, so a line
-            ' appears once for each lot row of the same article. Being an inner join, a line with
-            ' no lot row is dropped.
-            Dim join1 As New TJoin(TTipoJoin._INNER, "Boleta_Exterior_Detalle_Lote", "C", True)
+            ' appears once for each lot row of the same article. Being a left join, a line with
+            ' no lot row is kept with the default lot values.
+            Dim join1 As New TJoin(TTipoJoin._LEFT, "Boleta_Exterior_Detalle_Lote", "C", True)
             join1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             join1.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             join1.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
@@ -164,7 +166,7 @@ Partial Public Class TBoletaExterior
 
             ' Uses the same alias C as join1. Only one of the two is attached, so the selected lot
             ' columns resolve either way.
-            Dim join1Hist As New TJoin(TTipoJoin._INNER, "Boleta_Exterior_Detalle_Lote_Hist", "C", True)
+            Dim join1Hist As New TJoin(TTipoJoin._LEFT, "Boleta_Exterior_Detalle_Lote_Hist", "C", True)
             join1Hist.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             join1Hist.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             join1Hist.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
