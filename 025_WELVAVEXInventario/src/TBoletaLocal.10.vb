@@ -88,7 +88,7 @@ Partial Public Class TBoletaLocal
                         ' Detalle_Nota_Costo_Descuento; 100 and 15 give 85. The NOTACOSTO
                         ' filter below keeps only lines where this difference is not zero.
                         .Selected(New TExpOperation(New TField("E", "Detalle_Nota_Costo_Bruto"), OperacionExp.Diferencia, New TField("E", "Detalle_Nota_Costo_Descuento"), "Detalle_Costo_Neto"))
-                        .Selected(New TField("E", "Detalle_Nota_Costo_Impuesto"))
+                        .Selected(New TField("E", "Detalle_Nota_Costo_Impuesto", "Detalle_Impuesto"))
                         .Selected(New TValue(0, "Detalle_Subtotal_Neto"))
                         .Selected(New TValue(0, "Detalle_Gasto"))
                         .Selected(New TValue(0, "Detalle_Total"))
