@@ -140,7 +140,7 @@ Partial Public Class TBoletaLocal
                 lTable.PrimaryKey = lArrColumnsData
 
                 'En caso de ser proceso de Historico, el campo de boleta_id tiene nombre Orden_id, entonces se hace un alias
-                lDefDesc.Data.Tables(0).Columns("Orden_id").Namespace = "Boleta_Id"
+                lDefDesc.Data.Tables(0).Columns("Orden_id").ColumnName = "Boleta_Id"
                 ' On history, definitions get a zero percentage so only discounts stored on the
                 ' ticket show a value.
                 If pEsHist Then
@@ -178,6 +178,11 @@ Partial Public Class TBoletaLocal
         Next
 
 
+        If IsNothing(R) Then
+            R = pQueryData.Clone
+            R.TableName = "Descuentos"
+        End If
+
         lViewData = New DataView(R)
         lViewData.Sort = "Id"
 
@@ -199,9 +204,9 @@ Partial Public Class TBoletaLocal
 
         For Each lrowArtID As DataRow In lDtArtsDistintos.Rows
             Dim lTable As DataTable
-            ' This is the caller's table, not a copy, so Clear empties it for the caller;
+            ' This is an empty clone of the caller's table, so Clear leaves the caller's rows;
             ' lViewData was built on an earlier copy, so the filter still sees the rows.
-            Dim lTableClear As DataTable = pQueryData
+            Dim lTableClear As DataTable = pQueryData.Clone
             lTableClear.Clear()
             lViewData.RowFilter = "Articulo_Id = '" & lrowArtID("Articulo_ID") & "'"
 
@@ -224,6 +229,11 @@ Partial Public Class TBoletaLocal
             End If
         Next
 
+
+        If IsNothing(R) Then
+            R = pQueryData.Clone
+            R.TableName = "Impuestos"
+        End If
 
         lViewData = New DataView(R)
         lViewData.Sort = "Impuesto_Id"
