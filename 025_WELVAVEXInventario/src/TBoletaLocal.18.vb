@@ -130,6 +130,7 @@ Partial Public Class TBoletaLocal
                 ' CDate throws on a null or unparsable date. The Catch then returns False, and
                 ' rows inserted before this one are not removed here.
                 mFecha_Vencimiento = CDate(mDr("Fecha_Vencimiento"))
+                mDetalle_Existente = Existe_Articulo_Lote(CStr(mDr("Articulo_Id")), CStr(mDr("Lote")))
                 ' Clearing first keeps values from the previous row from carrying into this
                 ' insert.
                 mInsert.Clear()
