@@ -238,7 +238,7 @@ Partial Public Class TBoletaLocal
     ''' </summary>
     Public Function Obtiene_Estado(ByVal pEmp_id As Integer, ByVal pSuc_id As Integer, ByVal pId As Integer) As String
         ' The current table is searched first, then Boleta_Local_Encabezado_Hist. An empty string
-        ' means no row was found in either, or the archive query failed.
+        ' means no row was found in either, or a query failed.
         Try
 
             Dim Sql As New TQuery(Me._Transaccion.Conexion)
@@ -269,12 +269,12 @@ Partial Public Class TBoletaLocal
             Else
                 MENSAJES.Save_Msg(Me, Sql.MSG_Error, "Obtiene_Estado")
                 Me._MsgError = Sql.MSG_Error
-                Return False
+                Return String.Empty
             End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
-            Return False
+            Return String.Empty
         End Try
     End Function
 
