@@ -34,9 +34,9 @@ Partial Public Class TBoletaLocal
             QrFact.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
             QrFact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
             ' FechaHasta is moved forward one day so invoices stamped at any time on the last
-            ' day match. With <=, a row stamped exactly at midnight of the next day also
-            ' matches.
-            QrFact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(Param.FechaHasta.AddDays(1)))
+            ' day match. With <, a row stamped exactly at midnight of the next day does not
+            ' match.
+            QrFact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
 
             If QrFact.Open Then
 
