@@ -218,6 +218,7 @@ Partial Public Class TBoletaLocal
         End If
       Else
         Save_Msg(Me, Q1.MSG_Error, "Scaneo")
+        _MsgError = Q1.MSG_Error
         Return False
       End If
     Catch ex As Exception
