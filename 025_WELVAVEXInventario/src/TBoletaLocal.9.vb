@@ -117,8 +117,8 @@ Partial Public Class TBoletaLocal
                 _Cols.Initialize()
                 Return True
             Else
-                Save_Msg(Me, cmd_Det_Lote.MSG_Error, "List")
-                _MsgError = cmd_Det_Lote.MSG_Error
+                Save_Msg(Me, cmdLote_Det_Union.MSG_Error, "List")
+                _MsgError = cmdLote_Det_Union.MSG_Error
                 Return False
             End If
         Catch ex As Exception
