@@ -249,6 +249,11 @@ Partial Public Class TCompraDirigida
             End If
         Next
 
+        If IsNothing(dtDescuentos) Then
+            dtDescuentos = pQueryData.Clone
+            dtDescuentos.TableName = "Descuentos"
+        End If
+
         dvTemp = New DataView(dtDescuentos)
         dvTemp.Sort = "Id"
 
