@@ -273,8 +273,8 @@ Public Class TCalculoFactura : Inherits TManagerTable
 
 
         Try
-            eliminaFacturas()
-            insertaFacturas()
+            If Not eliminaFacturas() Then Return False
+            If Not insertaFacturas() Then Return False
             Return True
 
         Catch ex As Exception
@@ -420,6 +420,7 @@ Public Class TCalculoFactura : Inherits TManagerTable
 
                     Return True
                 End If
+                Return True
 
 
         Catch ex As Exception
