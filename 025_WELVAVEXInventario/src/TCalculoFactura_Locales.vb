@@ -301,8 +301,8 @@ Public Class TCalculoFactura_Locales
     ''' </summary>
     Public Function GuardaFacturas() As Boolean
         Try
-            Me.EliminaFacturas()
-            Me.InsertaFacturas()
+            If Not Me.EliminaFacturas() Then Return False
+            If Not Me.InsertaFacturas() Then Return False
             Return True
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
@@ -516,6 +516,7 @@ Public Class TCalculoFactura_Locales
                 Next
                 Return True
             End If
+            Return True
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
