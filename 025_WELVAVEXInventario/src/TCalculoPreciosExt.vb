@@ -83,6 +83,12 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             Sql.Where(New TField("Calculo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Calculo_id))
             If Sql.Open Then
                 If Sql.RowCount > 0 Then
+                    _MsgError = ""
+                    Dim Detalle As DataTable = Consultar_Detalle_Precios()
+                    If Detalle Is Nothing Then
+                        If _MsgError <> "" Then Return False
+                        Detalle = New DataTable("Detalle")
+                    End If
                     ' The two tables are added under fixed names. Clearing first removes any
                     ' tables left from an earlier load, since DataTableCollection rejects a second
                     ' table with the same name.
@@ -91,7 +97,7 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
                     ' position.
                     Sql.Data.TableName = "Encabezado"
                     _Data.Tables.Add(Sql.Data)
-                    _Data.Tables.Add(Consultar_Detalle_Precios())
+                    _Data.Tables.Add(Detalle)
                     Return True
                 Else
                     _MsgError = "El Calculo no existe"
@@ -173,6 +179,8 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             ' Modify does not roll back while _Iniciar_Transaccion is False.
             _Transaccion.RollBack()
             Return False
+        Finally
+            Me._Iniciar_Transaccion = True
         End Try
     End Function
 
@@ -421,6 +429,7 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
                 Sql.SetValue("Detalle_Precio_Red6", New TValue(Fila("Detalle_Precio_Red6")))
                 Sql.SetValue("Detalle_Impuesto_Final6", New TValue(Fila("Detalle_Impuesto_Final6")))
                 Sql.SetValue("Detalle_Precio_Final6", New TValue(Fila("Detalle_Precio_Final6")))
+                Sql.SetValue("Detalle_Margen_Final6", New TValue(Fila("Detalle_Margen_Final6")))
 
                 ' The current prices stored with the calculation are the tax-inclusive values that
                 ' Consultar_Detalle_Precios computed when the calculation was loaded, not values
