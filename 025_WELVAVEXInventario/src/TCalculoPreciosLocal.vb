@@ -252,6 +252,8 @@ Public Class TCalculoPreciosLocal
             _MsgError = ex.Message
             Me._Transaccion.RollBack()
             Return False
+        Finally
+            _Iniciar_Transaccion = True
         End Try
     End Function
 
