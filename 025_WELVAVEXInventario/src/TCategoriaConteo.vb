@@ -488,7 +488,7 @@ Public Class TCategoriaConteo
     Private Function InsertarDetalle() As Boolean
         Try
 
-            If Not IsNothing(_Data) Then
+            If Not IsNothing(_Cols.Detalle) Then
                 If _Cols.Detalle.Tables(0).Rows.Count > 0 Then
                     Dim _Datos As New WELVAVEX.AccesoDatos.TInsert(_Transaccion.Conexion)
 
@@ -513,7 +513,7 @@ Public Class TCategoriaConteo
                             .Into("Detalle_Conteo_Existencia", New TValue(_Renglon("Conteo_Existencia")))
                             .Into("Detalle_Conteo_Cantidad", New TValue(_Renglon("Conteo_Cantidad")))
                             .Into("Detalle_Conteo_Diferencia", New TValue(_Renglon("Conteo_Diferencia")))
-                            .Into("Detalle_Observaciones", New TValue(_Renglon("Detalle_Observaciones")))
+                            .Into("Detalle_Observaciones", New TValue(_Renglon(If(_Renglon.Table.Columns.Contains("Detalle_Observaciones"), "Detalle_Observaciones", "Conteo_Observaciones"))))
 
                             If .Execute Then
                                 ' The same insert object is reused for each row, so its fields are
