@@ -347,6 +347,10 @@ Public Class TCola_Picking_Impresor : Inherits TManagerTable
                                     xProc.SpName = "INV_Datos_Cola_Picking_List"
                                 Case Cola_Origen_Despacho.Despacho_Preventa
                                     xProc.SpName = "INV_Datos_Cola_Picking_List_PreVenta"
+                                Case Else
+                                    _MsgError = "Origen de cola sin procedimiento de detalle: " & pCola_origen.ToString()
+                                    Save_Msg(Me, "Impresor auto de Picking List", _MsgError)
+                                    Return False
                             End Select
 
                             ' Parameters are positional and must follow the procedure's order:
