@@ -193,6 +193,12 @@ Partial Public Class TCompraDirigida
                     If Not P1.Insert_Boleta_Local_Compra_Dirigida(CInt(R1("Emp_Id")), CInt(R1("Suc_Id")), CInt(R1("CDirigida_Id"))) Then
                         Throw New Exception(_MsgError)
                     End If
+
+                    Return True
+                Else
+                    Call Save_Msg(Me, Q1.MSG_Error, "Update")
+                    _MsgError = Q1.MSG_Error
+                    Return False
                 End If
             Else
                 If Q1.Execute Then
