@@ -14,10 +14,9 @@ Partial Public Class TCompraDirigida
 
         Try
 
-            ' The results of these two child deletes are not checked, so the detail delete runs
-            ' even when either of them fails.
-            Eliminar_Descuento_Compra_Dirigida(Param) 'Eliminar Descuentos
-            Eliminar_Impuesto_Compra_Dirigida(Param) 'Eliminar Impuestos
+            ' If either of these two child deletes fails, the detail delete does not run.
+            If Not Eliminar_Descuento_Compra_Dirigida(Param) Then Return False 'Eliminar Descuentos
+            If Not Eliminar_Impuesto_Compra_Dirigida(Param) Then Return False 'Eliminar Impuestos
 
 
             Dim _Delete_D As New TDelete(Me._Transaccion.Conexion)
@@ -64,6 +63,7 @@ Partial Public Class TCompraDirigida
                 Me._MsgError = _Delete_I.MSG_Error
                 Return False
             End If
+            Return True
 
 
         Catch ex As Exception
@@ -88,6 +88,7 @@ Partial Public Class TCompraDirigida
                 Me._MsgError = _Delete_I.MSG_Error
                 Return False
             End If
+            Return True
 
 
         Catch ex As Exception
