@@ -281,7 +281,7 @@ Partial Public Class TCompraDirigida
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Esta_Articulo_Detalle")
             _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 
@@ -301,8 +301,7 @@ Partial Public Class TCompraDirigida
 
             For Each pRows In _Cols.Detalle.Tables(0).Rows
 
-                ' A failed lookup in Esta_Articulo_Detalle also returns False, so this call cannot
-                ' tell "no line yet" from "query error".
+                ' A failed lookup in Esta_Articulo_Detalle throws, so False here means "no line yet".
                 If Esta_Articulo_Detalle(pRows("Articulo_Id")) Then
                     If Not Actualizar_Articulo(pRows) Then Throw New Exception(_MsgError)
                 Else
