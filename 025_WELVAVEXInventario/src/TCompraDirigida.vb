@@ -94,6 +94,7 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Try
+            _Transaccion.BeginTransaction()
             If Borrar_Impuestos() Then
                 If Borrar_Descuentos() Then
                     If Borrar_Detalle() Then
@@ -105,12 +106,14 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
                         Sql.Where(New TField("Suc_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.Suc_Id))
                         Sql.Where(New TField("CDirigida_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.CDirigida_Id))
                         If Sql.Execute Then
+                            _Transaccion.Commit()
                             Return True
                         Else
                             ' A failed header delete is logged and returns False without going
                             ' through the catch.
                             Metodos.Save_Msg(Me, Sql.MSG_Error, "Remove")
                             _MsgError = Sql.MSG_Error
+                            _Transaccion.RollBack()
                             Return False
                         End If
                     Else
@@ -125,6 +128,7 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
         Catch ex As Exception
             Metodos.Save_Msg(Me, ex.Message, "Remove")
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
 
@@ -205,13 +209,13 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
             Cnd.AddWhen(New TValue("AN"), New TValue("Anulado"))
             Cnd.AddWhen(New TValue("RE"), New TValue("Pedido"))
 
-            ' The creator is joined with a left join, and the applier, canceller and supplier with
-            ' inner joins.
+            ' The creator, applier and canceller are joined with left joins, and the supplier with
+            ' an inner join.
             Dim tj As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "B", True)
             tj.Where(New TField("A", "CDirigida_Usuario_Crea"), OperadoresFiltros.Operador_Igual, New TField("B", "Usuario_Id"))
-            Dim tj1 As New TJoin(TTipoJoin.Inner_join, "Seg_Usuario", "C", True)
+            Dim tj1 As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "C", True)
             tj1.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "CDirigida_Usuario_Aplica"))
-            Dim tj2 As New TJoin(TTipoJoin.Inner_join, "Seg_Usuario", "D", True)
+            Dim tj2 As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "D", True)
             tj2.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "CDirigida_Usuario_Anula"))
             Dim tj3 As New TJoin(TTipoJoin.Inner_join, "Proveedor", "E", True)
             tj3.Where(New TField("E", "Prov_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "Prov_Id"))
