@@ -156,6 +156,10 @@ Public Class TConteoEntrada
 
             ' Detail rows are deleted before the header. Any failure goes to the catch, where the
             ' rollback undoes both deletes.
+            If Not Eliminar_ConteoEntrada_Detalle_Lote() Then
+                Throw New Exception(_MsgError)
+            End If
+
             If Not Eliminar_Detalle() Then
                 Throw New Exception(_MsgError)
             End If
@@ -352,14 +356,17 @@ Public Class TConteoEntrada
                 Else
                     Save_Msg(Me, _Query.MSG_Error, "Detalle_Update")
                     _MsgError = _Query.MSG_Error
+                    Return 0
                 End If
             End If
 
             ' Lots for this article are replaced only when a non-empty DataMatrix table is loaded.
             ' The insert uses the _Cols key, so _Cols must hold the count being updated.
+            _Transaccion.BeginTransaction()
             If _Data.Tables.Contains("DataMatrix") AndAlso _Data.Tables("DataMatrix").Rows.Count > 0 Then
-                If Eliminar_ConteoEntrada_Detalle_Lote(pArticulo_Id) Then
-                    Insertar_ConteoEntrada_Detalle_Lote(pUsuarioId)
+                If Not Eliminar_ConteoEntrada_Detalle_Lote(pArticulo_Id) OrElse Not Insertar_ConteoEntrada_Detalle_Lote(pUsuarioId) Then
+                    _Transaccion.RollBack()
+                    Return 0
                 End If
             End If
 
@@ -373,18 +380,21 @@ Public Class TConteoEntrada
                 .Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, _Cols.Conteo_Tipo)
                 .Where(New TField("Articulo_id"), OperadoresFiltros.Igual, pArticulo_Id)
                 If .Execute Then
+                    _Transaccion.Commit()
                     Detalle_Actualizar_Cantidad = pCantidad
                 Else
                     Save_Msg(Me, .MSG_Error, "Detalle_Update")
                     _MsgError = .MSG_Error
-                    Detalle_Actualizar_Cantidad = pCantidad
+                    _Transaccion.RollBack()
+                    Detalle_Actualizar_Cantidad = 0
                 End If
             End With
         Catch ex As Exception
             MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
-            ' 0 is returned only when an exception is raised. A failed update still returns the
-            ' computed quantity.
+            ' 0 is returned when an exception is raised, and also when a read or update above
+            ' fails.
+            _Transaccion.RollBack()
             Return 0
         End Try
 
@@ -570,7 +580,6 @@ Public Class TConteoEntrada
                 .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Mayor, New TValue(0))
                 .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, _Cols.Suc_id)
                 .GroupBy("A", "Articulo_Id")
-                .GroupBy("B", "Impuesto_Porcentaje")
 
             End With
 
@@ -594,8 +603,8 @@ Public Class TConteoEntrada
                     ' Detalle_Recibido - Detalle_Cancelado. For example, 10 ordered, 4 received
                     ' and 1 cancelled leaves 5. The bonus line below works the same way:
                     ' Detalle_Bonifica 3 with 1 received leaves 2.
-                    .Selected(New TExpOperation(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Resta, New TField("D", "Detalle_Recibido")), OperacionExp.Resta, New TField("D", "Detalle_Cancelado"), "Cantidad_Orden"))
-                    .Selected(New TExpOperation(New TField("D", "Detalle_Bonifica"), OperacionExp.Resta, New TField("D", "Detalle_Recibido_Bonifica"), "Bonificacion_Orden"))
+                    .Selected(New TField("", "sum(D.Detalle_Cantidad - D.Detalle_Recibido - D.Detalle_Cancelado) Cantidad_Orden"))
+                    .Selected(New TField("", "sum(D.Detalle_Bonifica - D.Detalle_Recibido_Bonifica) Bonificacion_Orden"))
                 Else
                     .Selected(New TValue(0, "Cantidad_Orden"))
                     .Selected(New TValue(0, "Bonificacion_Orden"))
@@ -606,15 +615,6 @@ Public Class TConteoEntrada
                 .GroupBy("D", "Suc_id")
                 .GroupBy("D", "Emp_Id")
                 .GroupBy("D", pOrdenId)
-                ' These columns are selected without an aggregate, so SQL requires them in the
-                ' GROUP BY as well.
-                If pOrden = "Orden_Local_Detalle" Then
-                    .GroupBy("D", "Detalle_Cantidad")
-                    .GroupBy("D", "Detalle_Recibido")
-                    .GroupBy("D", "Detalle_Cancelado")
-                    .GroupBy("D", "Detalle_Bonifica")
-                    .GroupBy("D", "Detalle_Recibido_Bonifica")
-                End If
 
             End With
 
@@ -794,7 +794,6 @@ Public Class TConteoEntrada
                 .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Mayor, New TValue(0))
                 .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
                 .GroupBy("A", "Articulo_Id")
-                .GroupBy("B", "Impuesto_Porcentaje")
 
             End With
 
@@ -1235,7 +1234,7 @@ Public Class TConteoEntrada
 
             Else
                 Save_Msg(Me, .MSG_Error, "ScaneaArticuloWeb")
-                Return .MSG_Error
+                Return articulo
 
             End If
 
