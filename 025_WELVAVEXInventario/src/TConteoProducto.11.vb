@@ -85,7 +85,7 @@ Partial Public Class TConteoProducto
         Else
             sql_Query.Where(New TField("AB", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
         End If
-        sql_Query.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TField(pSuc_Id))
+        sql_Query.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
         sql_Query.Where(New TField("AB", "Bodega_id"), OperadoresFiltros.Igual, New TValue(pBod_id))
         If pCategoria_id > 0 Or pCasa_id > 0 Then
             sql_Query.Where(New TField("AB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
