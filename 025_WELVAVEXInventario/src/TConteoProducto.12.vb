@@ -44,9 +44,9 @@ Partial Public Class TConteoProducto
                         Return False
                     End If
                 Else
-                    ' On a query error _MsgError is left as it was. Only Save_Msg records the
-                    ' error.
+                    ' On a query error Save_Msg records the error and _MsgError carries it.
                     Save_Msg(Me, .MSG_Error, "ConsultarEstadoConteo")
+                    Me._MsgError = .MSG_Error
                     Return False
                 End If
             End With
