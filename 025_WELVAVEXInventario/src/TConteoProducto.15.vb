@@ -181,7 +181,7 @@ Partial Public Class TConteoProducto
                     Throw New Exception(wSql.MSG_Error)
                 End If
             Else
-                Throw New Exception(wSql.MSG_Error)
+                Throw New Exception(_MsgError)
             End If
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
