@@ -104,6 +104,10 @@ Public Partial Class TConteoProducto
 
                     If _UpdateResumen.Execute() Then
                         Return True
+                    Else
+                        Save_Msg(Me, _UpdateResumen.MSG_Error, "Conteo_WebUpdateUbicacion")
+                        _MsgError = _UpdateResumen.MSG_Error
+                        Return False
                     End If
                 Else
                     Save_Msg(Me, _QueryDetalle.MSG_Error, "Conteo_WebUpdateUbicacion")
