@@ -131,7 +131,8 @@ Partial Public Class TConteoProducto
             End If
         Else
             WELVAVEX.MENSAJES.Save_Msg(Me, Query.MSG_Error, "ScaneaArticuloWeb")
-            Return Query.MSG_Error
+            _MsgError = Query.MSG_Error
+            Return articulo
         End If
     End Function
 
@@ -238,8 +239,9 @@ Partial Public Class TConteoProducto
                 Return Query.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            ' A failed query also returns 1.
-            Return 1
+            ' A failed query raises an error instead of returning an id.
+            _MsgError = Query.MSG_Error
+            Throw New Exception(Query.MSG_Error)
         End If
     End Function
 
