@@ -136,13 +136,28 @@ Partial Public Class TConteoProducto
 
             'Procesamos el detalle
             If Eliminar_Conteo_Detalle_Lote("") Then
-                Insertar_Conteo_Detalle_Lote(pUsuarioId)
+                If Not Insertar_Conteo_Detalle_Lote(pUsuarioId) Then
+                    Throw New Exception(_MsgError)
+                End If
+            Else
+                Throw New Exception(_MsgError)
             End If
-            ' The result of Insertar_Conteo_Detalle_Lote does not change this return value.
+            ' A failed delete or insert of the lot detail makes this function return False.
             Return True
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Guardar_Cambios_Detalle")
             _MsgError = ex.Message
+            Try
+                Using sqlConnc As New SqlConnection(_Transaccion.Conexion.StringDeConexion)
+                    Dim SqlCommDrop As New SqlCommand("If Exists(Select 1 From sys.objects Where Name = '" & NombreTablaTemporal_Base & "') Begin " &
+                                                      "Drop Table " & NombreTablaTemporal_Base &
+                                                      " End",
+                                                      sqlConnc)
+                    sqlConnc.Open()
+                    SqlCommDrop.ExecuteNonQuery()
+                End Using
+            Catch
+            End Try
             Return False
         End Try
     End Function
@@ -317,6 +332,10 @@ Partial Public Class TConteoProducto
             If oQuery.RowCount > 0 Then
                 blRetorno = False
             End If
+        Else
+            Save_Msg(Me, oQuery.MSG_Error, "Verificar_Detalle_Aplicado")
+            _MsgError = oQuery.MSG_Error
+            blRetorno = False
         End If
 
         Return blRetorno
