@@ -80,6 +80,8 @@ Partial Public Class TConteoProducto
             ConsultaConteoLote.Selected(New TSum(New TField("X", "Conteo"), "Conteo"))
             ConsultaConteoLote.Selected(New TMax(New TField("X", "Fecha_Vencimiento"), "Fecha_Vencimiento"))
             ConsultaConteoLote.From(New TFrom(MyUnion, "X"))
+            ConsultaConteoLote.GroupBy("X", "Articulo_Id")
+            ConsultaConteoLote.GroupBy("X", "Lote_Numero")
 
             'Join contra el detalle
             Dim MyJoinLotes As New TJoin(TTipoJoin.INNER, ConsultaConteoLote, "AA")
