@@ -115,7 +115,9 @@ Partial Public Class TConteoProducto
 
             sql = New TUpdate(_Transaccion.Conexion)
             sql.Table = "INV_Conteo_Detalle"
-            sql.SetValue("Detalle_Desc_Porc_Venta", New TField("A", "Descuento_Monto"))
+            Dim CASE_Montos As New TCase(New TField("Descuento_Global"), New TField("Descuento_Monto"))
+            CASE_Montos.AddWhen(New TValue(1), New TField("C", "Porcentaje_Contado"))
+            sql.SetValue("Detalle_Desc_Porc_Venta", CASE_Montos)
 
             sql.From(New TFrom("Descuento_Venta", "A", True))
             sql.From(JOIN_Sucursal)
@@ -147,7 +149,7 @@ Partial Public Class TConteoProducto
 
             ' Lines that already hold this amount are skipped. The product routine has no such
             ' filter, so it rewrites every matching line.
-            sql.Where(New TField("E", "Detalle_Desc_Porc_Venta"), OperadoresFiltros.Distinto, New TField("A", "Descuento_Monto"))
+            sql.Where(New TField("E", "Detalle_Desc_Porc_Venta"), OperadoresFiltros.Distinto, CASE_Montos)
 
             If sql.Execute() = False Then
                 Throw New Exception(sql.MSG_Error)
