@@ -268,9 +268,8 @@ Partial Public Class TConteoProducto
             Q1.OrdenBy("A", "Conteo_Fecha", TipoOrden.Ascendente)
 
             If Q1.Open Then
-                ' _Eof is set False whatever the row count. Use the row count of the added table
-                ' to detect an empty list.
-                Me._Eof = False
+                ' _Eof is set from the row count, so an empty list reads as end of data.
+                Me._Eof = (Q1.RowCount <= 0)
                 Me.Clear()
                 Me._Data.Tables.Add(Q1.Data)
                 Me._MsgError = ""
