@@ -356,14 +356,12 @@ Partial Public Class TConteoProducto
             ' 12 comes before a pack of 6 and then a single unit of 1.
             Cmd.OrdenBy("B", "Tipo_Cantidad_Equivalencia", TipoOrden.DESC)
             If Cmd.Open Then
-                _Eof = False
+                _Eof = Cmd.RowCount <= 0
 
                 Clear()
                 Data.Tables.Add(Cmd.Data)
 
                 _MsgError = ""
-
-                Col.Initialize()
 
                 Return True
             Else
