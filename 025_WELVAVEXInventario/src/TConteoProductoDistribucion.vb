@@ -565,6 +565,7 @@ Public Class TConteoProductoDistribucion
                     del.Where(New TField("Suc_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Suc_id))
                     del.Where(New TField("Bodega_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Bodega_id))
                     del.Where(New TField("Conteo_Tipo"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Tipo))
+                    del.Where(New TField("Conteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Conteo_id))
                     del.Where(New TField("SubConteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.SubConteo_id))
                     del.Where(New TField("Articulo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Articulo_id))
                     If del.Execute Then
@@ -602,6 +603,7 @@ Public Class TConteoProductoDistribucion
                     del.Where(New TField("Suc_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Suc_id))
                     del.Where(New TField("Bodega_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Bodega_id))
                     del.Where(New TField("Conteo_Tipo"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Tipo))
+                    del.Where(New TField("Conteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Conteo_id))
                     del.Where(New TField("SubConteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.SubConteo_id))
                     del.Where(New TField("Articulo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Articulo_id))
                     If del.Execute Then
@@ -628,14 +630,18 @@ Public Class TConteoProductoDistribucion
             Dim Upd As New TUpdate(Me._Transaccion.Conexion)
 
             'LOTES
+            Me._Transaccion.BeginTransaction()
             If Me._Data.Tables.Contains("DataMatrix") Then
                 ' An empty DataMatrix leaves the stored batches intact, whereas
                 ' SubConteo_ActualizaDetalle_LoteTF deletes them in the same case.
                 If Me._Data.Tables("DataMatrix").Rows.Count > 0 Then
                     If Eliminar_SubConteo_Detalle_Lote(Me._ColsDetalle.Articulo_id) Then
-                        ' The count update below runs whether or not the batch steps succeed. A
-                        ' failure there shows only in _MsgError and the message log.
-                        Call Insertar_SubConteo_Detalle_Lote(pUsuarioId)
+                        ' A failed batch insert rolls back the delete and returns False. A failed
+                        ' delete shows only in _MsgError and the message log.
+                        If Not Insertar_SubConteo_Detalle_Lote(pUsuarioId) Then
+                            Me._Transaccion.RollBack()
+                            Return False
+                        End If
                     End If
                 End If
             End If
@@ -651,15 +657,18 @@ Public Class TConteoProductoDistribucion
             Upd.Where(New TField("SubConteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.SubConteo_id))
             Upd.Where(New TField("Articulo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Articulo_id))
             If Upd.Execute Then
+                Me._Transaccion.Commit()
                 Return True
             Else
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Upd.MSG_Error, "ModificaDetalle_Web")
                 Me._MsgError = Upd.MSG_Error
+                Me._Transaccion.RollBack()
                 Return False
             End If
         Catch ex As Exception
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             Me._MsgError = ex.Message
+            Me._Transaccion.RollBack()
             Return False
         End Try
 
@@ -1130,6 +1139,7 @@ Public Class TConteoProductoDistribucion
             Del.Where(New TField("Suc_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Suc_id))
             Del.Where(New TField("Bodega_Id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Bodega_id))
             Del.Where(New TField("Conteo_Tipo"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Tipo))
+            Del.Where(New TField("Conteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.Conteo_id))
             Del.Where(New TField("SubConteo_id"), OperadoresFiltros.igual, New TValue(Me._ColsDetalle.SubConteo_id))
             If pArticulo_Id <> "" Then
                 Del.Where(New TField("Articulo_id"), OperadoresFiltros.igual, New TValue(pArticulo_Id))
