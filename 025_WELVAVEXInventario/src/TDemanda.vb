@@ -36,7 +36,7 @@ Public Class TDemanda
             Dim Fila As DataRow
 
             If Not IsNothing(_Data) Then
-                If Not IsNothing(_Data.Tables(0)) Then
+                If _Data.Tables.Count > 0 Then
                     If _Data.Tables(0).Rows.Count > 0 Then
                         Dim sql As New WELVAVEX.AccesoDatos.TInsert(_Transaccion.Conexion)
 
@@ -245,7 +245,9 @@ Public Class TDemanda
                 Return CLng(sql.Data.Rows(0)("Maximo") + 1)
             End If
         Else
-            Return 1
+            Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, sql.MSG_Error, "GetNext_Identity")
+            _MsgError = sql.MSG_Error
+            Throw New Exception(sql.MSG_Error)
         End If
 
     End Function
