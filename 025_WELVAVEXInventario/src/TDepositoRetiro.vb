@@ -253,7 +253,9 @@ Public Class TDepositoRetiro
 				End If
 
 				'cheques aplicados
+				Dim sMsgRetiros As String = _MsgError
 				Dim oData4 As DataTable = List_Cheques_Retiro(Param)
+				If _MsgError = "" Then _MsgError = sMsgRetiros
 				If Not IsNothing(oData4) Then
 					If IsNothing(oReturn.Datos) Then
 						oReturn.Datos = New DataSet
@@ -1443,8 +1445,8 @@ Public Class TDepositoRetiro
 
 	''' <summary>
 	''' Builds table tmp with one row per deposited withdrawal or adjustment in the deposit's
-	''' currency, then RetirosMonedas with the totals. Both tables are added to _Cols.Detalle, and
-	''' DataSet.Tables.Add throws for a name already present, so this cannot run twice on the same
+	''' currency, then RetirosMonedas with the totals. Both tables are added to _Cols.Detalle,
+	''' replacing any tables of the same names left there by an earlier run on the same
 	''' Detalle.
 	''' </summary>
 	Private Function Obtengo_Retiro_Monedas() As Boolean
@@ -1518,6 +1520,12 @@ Public Class TDepositoRetiro
 					Next
 
 					If Not IsNothing(oData2) Then
+						If _Cols.Detalle.Tables.Contains("RetirosMonedas") Then
+							_Cols.Detalle.Tables.Remove("RetirosMonedas")
+						End If
+						If _Cols.Detalle.Tables.Contains("tmp") Then
+							_Cols.Detalle.Tables.Remove("tmp")
+						End If
 						_Cols.Detalle.Tables.Add(oData2)
 
 						'obtengo totales por moneda
