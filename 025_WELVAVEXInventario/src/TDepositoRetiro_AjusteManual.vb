@@ -110,6 +110,8 @@ Public Class TDepositoRetiro_AjusteManual
             _Cols.Estado = .Item("Ajuste_Estado")
             _Cols.Deposito_id = .Item("Deposito_id")
             _Cols.Autorizador_id = .Item("Autorizador_id")
+            _Cols.Usuario_id = .Item("Usuario_id")
+            _Cols.Moneda_id = .Item("Moneda_id")
         End With
     End Sub
     ''' <summary>
