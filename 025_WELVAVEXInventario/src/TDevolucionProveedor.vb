@@ -76,6 +76,7 @@ Public Class TDevolucionProveedor
     ''' longer found is rejected without writing anything.
     ''' </summary>
     Public Overrides Function Modify() As Boolean
+        Dim Iniciada As Boolean = False
         Try
             Dim MsgMod As String
             MsgMod = ValidaEstadoDevolucion()
@@ -84,6 +85,7 @@ Public Class TDevolucionProveedor
             Else
                 '* Inicia la Transaccion
                 _Transaccion.BeginTransaction()
+                Iniciada = True
 
                 '*** Modificar el Encabezado
                 If Not Modificar_Encabezado() Then Throw New Exception(_MsgError)
@@ -104,6 +106,7 @@ Public Class TDevolucionProveedor
         Catch ex As Exception
             Call Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            If Iniciada Then _Transaccion.RollBack()
             Return False
         End Try
     End Function
@@ -114,6 +117,7 @@ Public Class TDevolucionProveedor
     ''' Aplicar does that as a separate call.
     ''' </summary>
     Public Function Modify_Aplicar() As Boolean
+        Dim Iniciada As Boolean = False
         Try
             Dim MsgMod As String
             MsgMod = ValidaEstadoDevolucion()
@@ -122,6 +126,7 @@ Public Class TDevolucionProveedor
             Else
                 '* Inicia la Transaccion
                 _Transaccion.BeginTransaction()
+                Iniciada = True
 
                 '*** Modificar el Encabezado
                 If Not Modificar_Encabezado() Then Throw New Exception(_MsgError)
@@ -139,6 +144,7 @@ Public Class TDevolucionProveedor
         Catch ex As Exception
             Call Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            If Iniciada Then _Transaccion.RollBack()
             Return False
         End Try
     End Function
@@ -148,6 +154,7 @@ Public Class TDevolucionProveedor
     ''' same four keys. Keep the header last so nothing is left pointing at a missing return.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
+        Dim Iniciada As Boolean = False
         Try
             Dim MsgMod As String
             MsgMod = ValidaEstadoDevolucion()
@@ -156,6 +163,7 @@ Public Class TDevolucionProveedor
             Else
                 '* Inicia la Transaccion
                 _Transaccion.BeginTransaction()
+                Iniciada = True
 
                 '*** Borrar el Detalle Lote
                 If Not Borrar_Detalle_Lotes() Then Throw New Exception(_MsgError)
@@ -176,6 +184,7 @@ Public Class TDevolucionProveedor
         Catch ex As Exception
             Call Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
+            If Iniciada Then _Transaccion.RollBack()
             Return False
         End Try
     End Function
