@@ -67,8 +67,9 @@ Public Class TEtiqueta
                     _MsgError = "No hay datos"
                 End If
             Else
-                ' When the open fails, _Eof and _MsgError are not updated, so they keep the values
-                ' from an earlier call.
+                ' When the open fails, _Eof is cleared and _MsgError takes the query's error.
+                _Eof = False
+                _MsgError = pSql.MSG_Error
                 Save_Msg(Me, pSql.MSG_Error, "ListarDatos")
             End If
             Return Nothing
@@ -121,7 +122,7 @@ Public Class TEtiqueta
                     _MsgError = "No hay detalle"
                 End If
             Else
-                ' As in ListarDatos, an open failure leaves _Eof and _MsgError with their earlier
+                ' Unlike ListarDatos, an open failure leaves _Eof and _MsgError with their earlier
                 ' values.
                 Save_Msg(Me, pSql.MSG_Error, "ListarDetalle")
             End If
