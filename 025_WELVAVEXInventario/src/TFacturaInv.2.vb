@@ -32,7 +32,7 @@ Partial Public Class TFacturaInv
             CsCS.AddWhen(New TValue(0), New TField("A", "Factura_Servicios"))
             ' The return row is matched on all five parts of the invoice key. The doc type, branch
             ' and till come from the return's own *_Factura columns.
-            Dim JFD As New TJoin(TTipoJoin.Inner, "Factura_Devolucion", "FD", True)
+            Dim JFD As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD", True)
             JFD.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
             JFD.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
             JFD.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Factura"))
