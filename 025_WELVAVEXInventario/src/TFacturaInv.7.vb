@@ -53,9 +53,10 @@ Partial Public Class TFacturaInv
                 pDtImpuestos = oImpuesto.Data
                 Return True
             Else
-                ' On this path the error is logged but _MsgError is left as it was. Only the
-                ' exception path below sets it.
+                ' On this path the error is logged and also kept in _MsgError, as on the
+                ' exception path below.
                 Metodos.Save_Msg(Me, oImpuesto.MSG_Error, "Cargar_Impuestos")
+                _MsgError = oImpuesto.MSG_Error
                 Return False
             End If
         Catch ex As Exception
