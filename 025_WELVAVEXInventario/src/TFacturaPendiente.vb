@@ -179,13 +179,13 @@ Public Class TFacturaPendiente
 
         Dim oRow As DataRow = _Data.Tables(0).Rows(0)
         _Cols.Emp_Id = oRow("Emp_Id")
-        _Cols.Suc_Id = oRow("Comision_Id")
-        _Cols.Pendiente = oRow("Comision_Nombre")
-        _Cols.Pendiente_Fecha = oRow("Comision_Fecha")
-        _Cols.TipoDoc_id = oRow("Comision_Fecha_Inicial")
-        _Cols.Caja_Id = oRow("Comision_Fecha_Final")
-        _Cols.Factura_Id = oRow("Comision_Estado")
-        _Cols.Mov_Id = oRow("Comision_Estado")
+        _Cols.Suc_Id = oRow("Suc_Id")
+        _Cols.Pendiente = oRow("Pendiente_Id")
+        _Cols.Pendiente_Fecha = oRow("Pendiente_Fecha")
+        _Cols.TipoDoc_id = oRow("TipoDoc_Id")
+        _Cols.Caja_Id = oRow("Caja_Id")
+        _Cols.Factura_Id = oRow("Factura_Id")
+        _Cols.Mov_Id = oRow("Mov_Id")
 
         oRow = Nothing
     End Sub
