@@ -106,7 +106,7 @@ Public Class TInvDespachoUsuario
             CT.Where(New TField("C", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
             ' Headers whose Desp_Estado is in this set are left out, so they count toward no
             ' user's pending totals.
-            CT.Where(New TField("C", "Desp_Estado"), OperadoresFiltros.Distinto, New TConjunto("'PK','CO'"))
+            CT.Where(New TField("C", "Desp_Estado"), OperadoresFiltros.No_En, New TConjunto("'PK','CO'"))
 
             ' One row per sub-order and counting user, with lines and quantities summed over that
             ' sub-order's header rows.
@@ -132,9 +132,9 @@ Public Class TInvDespachoUsuario
             JDE.Where(New TField("DE", "Desp_Usuario_Conteo"), OperadoresFiltros.Igual, New TField("E", "Detalle_Usuario_Id"))
 
             Dim CT2 As New TQuery(_Transaccion.Conexion)
-            ' The Top 1 prefix is written into the first field's text so it follows SELECT
+            ' The Top prefix is written into the first field's text so it follows SELECT
             ' directly. Keep it the first Selected column.
-            CT2.Selected(New TField(" Top 1 E.Pedido_Id"))
+            CT2.Selected(New TField(" Top 100 Percent E.Pedido_Id"))
             CT2.Selected(New TField("E", "SubPedido_Id"))
             CT2.Selected(New TField("E", "Suc_Id"))
             CT2.Selected(New TField("E", "Detalle_Estado"))
@@ -143,7 +143,9 @@ Public Class TInvDespachoUsuario
             CT2.Selected(New TField("E", "Detalle_Usuario_Id"))
             CT2.From(New TFrom("Inv_Despacho_Tiempo", "E", True))
             CT2.From(JDE)
-            ' Together with Top 1 this keeps the single timing row with the highest Consecutivo.
+            ' Keeps, for each user, the timing row with the highest Consecutivo.
+            CT2.Where(New TField("E", "Consecutivo"), OperadoresFiltros.Igual, New TField("(Select Max(T.Consecutivo) From Inv_Despacho_Tiempo T Where T.Emp_Id = E.Emp_Id And T.CEDI_Id = E.CEDI_Id And T.Detalle_Usuario_Id = E.Detalle_Usuario_Id)"))
+            ' Top 100 Percent lets this ordering stay inside the subquery.
             CT2.OrdenBy(New TField("E", "Consecutivo"), TipoOrden.Desc)
 
             ' Inner join, so users with no matching timing row are also left out.
