@@ -390,6 +390,7 @@ Partial Public Class TMovimiento
             End With
 
             If Not QColaTransito.Insert Then
+                _MsgError = QColaTransito.MSG_Error
                 Return False
             Else
                 Return True
