@@ -211,6 +211,8 @@ Partial Public Class TMovimiento
                         _Data.Tables.Add(.Data)
                         GoTo BorrarTablaFisica
                     End If
+                Else
+                    Throw New Exception("Error al consultar los errores de validación.")
                 End If
             End With
 
@@ -237,6 +239,8 @@ Partial Public Class TMovimiento
                             .Data.TableName = "Existencia"
                             _Data.Tables.Add(.Data)
                         End If
+                    Else
+                        Throw New Exception("Error al consultar la existencia.")
                     End If
                 End With
             Else
