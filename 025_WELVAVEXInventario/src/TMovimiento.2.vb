@@ -165,12 +165,12 @@ Partial Public Class TMovimiento
 
             If vQry.Open() Then
                 If vQry.RowCount > 0 Then
+                    Clear()
                     _Data.Tables.Add(vQry.Data)
                     Record_Load_List()
 
                     vResultado = True
                     _Eof = False
-                    Clear()
                 Else
                     _Eof = True
                     _MsgError = "No hay datos"
