@@ -96,6 +96,7 @@ Partial Public Class TMovimiento
                 End If
             Else
                 WELVAVEX.MENSAJES.Save_Msg(Me, _Sql.MSG_Error, "ListaXFechas")
+                _MsgError = _Sql.MSG_Error
                 Return False
             End If
 
@@ -187,6 +188,7 @@ Partial Public Class TMovimiento
                 End If
             Else
                 WELVAVEX.MENSAJES.Save_Msg(Me, _Sql.MSG_Error, "ListaXFechasRecepcion")
+                _MsgError = _Sql.MSG_Error
                 Return False
             End If
 
