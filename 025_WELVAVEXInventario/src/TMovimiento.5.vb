@@ -188,8 +188,8 @@ Partial Public Class TMovimiento
                     End If
 
                 Else
-                    MENSAJES.Metodos.Save_Msg(Me, "No Existe la Cadena", "List")
-                    _MsgError = selectSuc.MSG_Error
+                    MENSAJES.Metodos.Save_Msg(Me, "No Existe la Sucursal", "List")
+                    _MsgError = "No Existe la Sucursal"
                     Return False
 
                 End If
