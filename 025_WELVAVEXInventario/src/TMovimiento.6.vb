@@ -56,7 +56,7 @@ Partial Public Class TMovimiento
             End If
 
             If Valor_Registrado(cId) Then
-                GetNext_Identity()
+                cId = GetNext_Identity()
             End If
 
             Return cId
