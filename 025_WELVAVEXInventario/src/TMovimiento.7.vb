@@ -134,6 +134,7 @@ Partial Public Class TMovimiento
             Qry.From(New TFrom("Mov_Inventario_Detalle_Lote", "A", True))
             Qry.From(New TFrom("Articulo_Info", "B", True))
 
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
             Qry.Where(New TField("A", "Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
