@@ -146,8 +146,8 @@ Partial Public Class TPreventa
                     ' Inside this branch the count is positive, so _Eof is always False here.
                     _Eof = _union.RowCount <= 0
 
-                    ' Clear is called only after the union opened and returned rows, so a failed
-                    ' or empty load never reaches it.
+                    ' Clear is called only after the union opened, so a failed load never reaches
+                    ' it.
                     Clear()
 
                     _union.Data.TableName = "Detalle"
@@ -223,6 +223,11 @@ Partial Public Class TPreventa
                     _MsgError = ""
                     Me._Cols.Initialize()
                     Return True
+                Else
+                    _Eof = True
+                    Clear()
+                    _MsgError = ""
+                    Return False
                 End If
             Else
                 MENSAJES.Save_Msg(Me, _union.MSG_Error, "List_Detail")
@@ -366,6 +371,11 @@ Partial Public Class TPreventa
                     _MsgError = ""
                     Me._Cols.Initialize()
                     Return True
+                Else
+                    _Eof = True
+                    Clear()
+                    _MsgError = ""
+                    Return False
                 End If
             Else
                 ' Throwing lets the Catch log the message under "List_Detail" and return False.
@@ -477,6 +487,8 @@ Partial Public Class TPreventa
                                     Throw New Exception("Comprometido " & _cola.MSG_Error & " " & _cola.SQL)
                                 End If
                             Next
+                        Else
+                            Throw New Exception("Comprometido " & .MSG_Error)
                         End If
                     End With
                 End If
