@@ -230,28 +230,28 @@ Public Class TEmisor_FE
 		Try
 			'Carga los campos de llave en la columnas
 			Dim Query As New TQuery(_Conexion)
-			Query.Selected(New TField("A", "Id"))
+			Query.Selected(New TField("A", "IdEmisor"))
 			Query.Selected(New TField("A", "Nombre"))
 			Query.Selected(New TField("A", "TipoIdentificacion"))
 			Query.Selected(New TField("A", "NumIdentificacion"))
-			Query.Selected(New TField("A", "NumIdentificacionExtranjero"))
+			Query.Selected(New TField("A", "Pais"))
 			Query.Selected(New TField("A", "NombreComercial"))
 			Query.Selected(New TField("A", "IdProvincia"))
 			Query.Selected(New TField("A", "IdCanton"))
 			Query.Selected(New TField("A", "IdDistrito"))
 			Query.Selected(New TField("A", "IdBarrio"))
 			Query.Selected(New TField("A", "OtrasSenas"))
-			Query.Selected(New TField("A", "CodigoPaisTel"))
+			Query.Selected(New TField("A", "NumeroAreaTel"))
 			Query.Selected(New TField("A", "NumeroTel"))
-			Query.Selected(New TField("A", "CodigoPaisFax"))
+			Query.Selected(New TField("A", "NumeroAreaFax"))
 			Query.Selected(New TField("A", "NumeroFax"))
 			Query.Selected(New TField("A", "CorreoElectronico"))
-			Query.From(New TFrom("Receptor", "A", True))
+			Query.From(New TFrom("Emisor", "A", True))
 
 			Query.Where(New TField("A", "NumIdentificacion"), OperadoresFiltros.Igual, New TValue(_Cols.NumIdentificacion))
 
-			' A failed query and a missing match both return False, and MSG_Error is left
-			' unchanged, so the two cannot be told apart.
+			' A failed query and a missing match both return False. A failure is logged and its
+			' text is kept in MSG_Error.
 			If Query.Open Then
 				If Query.RowCount > 0 Then
 					Return True
@@ -259,11 +259,15 @@ Public Class TEmisor_FE
 					Return False
 				End If
 			Else
+				Save_Msg(Me, Query.MSG_Error, "Exists")
+				_MsgError = Query.MSG_Error
 				Return False
 			End If
 
 		Catch ex As Exception
-			' Exceptions are swallowed here without logging.
+			' Exceptions are logged and their text is kept in MSG_Error.
+			Save_Msg(Me, ex.Message, "Exists")
+			_MsgError = ex.Message
 			Return False
 		End Try
 	End Function
