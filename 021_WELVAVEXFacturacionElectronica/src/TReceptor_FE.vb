@@ -34,7 +34,7 @@ Public Class TReceptor_FE
     End Sub
 
     ''' <summary>
-    ''' Record_Load reads table 0 of this DataSet, so replacing it changes what ListKey loads into
+    ''' Record_Load reads the last table of this DataSet, so replacing it changes what ListKey loads into
     ''' Col.
     ''' </summary>
     Public Property Data() As DataSet
@@ -249,8 +249,8 @@ Public Class TReceptor_FE
                           New TValue(_Cols.Id))
             If _Select.Open Then
                 If _Select.RowCount > 0 Then
-                    ' The result table is appended after any table already in Data, while
-                    ' Record_Load reads only the first one.
+                    ' The result table is appended after any table already in Data, and
+                    ' Record_Load reads only the last one.
                     _Data.Tables.Add(_Select.Data)
                     Record_Load()
                     Return True
@@ -485,13 +485,13 @@ Public Class TReceptor_FE
     End Function
 
     ''' <summary>
-    ''' Always reads the first row of the first table in Data. Data must therefore be empty before
-    ''' ListKey or ListKey_Con_Formato runs, or an earlier table is read instead. The table must
+    ''' Always reads the first row of the last table in Data, which is the one ListKey or
+    ''' ListKey_Con_Formato has just appended. The table must
     ''' also include both formatted-identification columns, which only those two queries select.
     ''' </summary>
     Protected Sub Record_Load()
         _Cols.Initialize()
-        With _Data.Tables(0).Rows(0)
+        With _Data.Tables(_Data.Tables.Count - 1).Rows(0)
             _Cols.Id = .Item("Id")
             _Cols.Nombre = .Item("Nombre")
             _Cols.TipoIdentificacion = .Item("TipoIdentificacion")
