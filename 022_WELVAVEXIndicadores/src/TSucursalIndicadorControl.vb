@@ -37,18 +37,10 @@ Public Class TSucursalIndicadorControl
 
                 .Into("Indicador_Id", New TValue(_Cols.Id))
                 .Into("Fecha_Envio", New TValue(_Cols.Fecha_Envio))
+                .Into("Indicador_Tipo", New TValue(_Cols.Tipo))
 
                 If .Execute Then
-                    Dim Query As New TQuery(_Transaccion.Conexion)
-
-                    ' If this read opens, the database value replaces the computed Id. If it
-                    ' fails, the computed Id stays and the insert still returns True.
-                    Query.Selected(New TField("@@identity"))
-
-                    If Query.Open Then
-                        _Cols.Id = Query.Data.Rows(0)(0)
-                    End If
-
+                    ' The table has no identity column, so Col.Id keeps the computed key.
                     Return True
                 Else
                     Save_Msg(Me, .MSG_Error, "Insert")
@@ -124,6 +116,7 @@ Public Class TSucursalIndicadorControl
 
             Query.Selected(New TField("Indicador_Id"))
             Query.Selected(New TField("Fecha_Envio"))
+            Query.Selected(New TField("Indicador_Tipo"))
 
             Query.From(New TFrom("Sucursal_Indicador_Control", "A", True))
 
@@ -160,7 +153,7 @@ Public Class TSucursalIndicadorControl
             Dim Query As New TQuery(_Transaccion.Conexion)
 
             Query.Selected(New TField("A", "Indicador_Id", "Id"))
-            Query.Selected(New TField("A", "Fecha_Envio", "Tipo"))
+            Query.Selected(New TField("A", "Fecha_Envio", "Fecha_Envio"))
 
             Query.From(New TFrom("Sucursal_Indicador_Control", "A", True))
 
@@ -217,6 +210,8 @@ Public Class TSucursalIndicadorControl
                           }).ToList
                 End If
             Else
+                Save_Msg(Me, Query.MSG_Error, "Lista")
+                Me._MsgError = Query.MSG_Error
                 Retorno = Nothing
             End If
 
@@ -229,13 +224,14 @@ Public Class TSucursalIndicadorControl
     End Function
 
     ''' <summary>
-    ''' Copies only Indicador_Id from the first loaded row into Col.
+    ''' Copies Indicador_Id and Indicador_Tipo from the first loaded row into Col.
     ''' </summary>
     Protected Overrides Sub Record_Load()
         _Cols.Initialize()
 
         With _Data.Tables(0).Rows(0)
             _Cols.Id = .Item("Indicador_Id")
+            _Cols.Tipo = .Item("Indicador_Tipo").ToString()
         End With
     End Sub
 
