@@ -367,7 +367,7 @@ Public Class TCentroCostoConta
             Else
                 Save_Msg(Me, Sql.MSG_Error, "ListKey_CuentaSAP_Padres")
                 Me._MsgError = Sql.MSG_Error
-                Return False
+                Return ""
             End If
             ' ***********************************************************************
         Catch ex As Exception
@@ -387,8 +387,11 @@ Public Class TCentroCostoConta
                 ' which is used to look up the parent's level; the next line then replaces it with
                 ' the parent's ID. A parent at level 3 gives the new center level 4. A parent that
                 ' is not found gives level 2 and an empty Padres.
+                Me._MsgError = ""
                 Me._Cols.Nivel = Me.ListKey_CuentaSAP_Nivel() + 1
+                If Me._MsgError <> "" Then Return False
                 Me._Cols.Padres = Me.ListKey_CuentaSAP_Padres()
+                If Me._MsgError <> "" Then Return False
             End If
 
             Sql.Table = "SAP_Catalogo_Centro_Costo"
@@ -604,7 +607,7 @@ Public Class TCentroCostoConta
                     StrProcedimiento.Append("Else")
                     StrProcedimiento.Append(" begin")
                     StrProcedimiento.Append(vbCrLf)
-                    StrProcedimiento.Append("  update " & cNombreTempCentros & " set Padre_id = b.ID  from " & cNombreTempCentros & " a inner join SAP_Catalogo_Centro_Costo b on a.Emp_id = b.Emp_id	and a.Cadena_id = b.Cadena_id and a.Padre = b.Centro_Costo")
+                    StrProcedimiento.Append("  update " & cNombreTempCentros & " set Padre_id = b.ID, Nivel = b.Nivel + 1  from " & cNombreTempCentros & " a inner join SAP_Catalogo_Centro_Costo b on a.Emp_id = b.Emp_id	and a.Cadena_id = b.Cadena_id and a.Padre = b.Centro_Costo")
                     StrProcedimiento.Append(vbCrLf)
                     StrProcedimiento.Append(" End ")
                     StrProcedimiento.Append(vbCrLf)
@@ -628,7 +631,7 @@ Public Class TCentroCostoConta
                     StrProcedimiento.Append(vbCrLf)
                     StrProcedimiento.Append(" Insert into SAP_Catalogo_Centro_Costo
 			                          (Emp_id,ID,Centro_Costo,Nombre,Padres,Nivel,Estado,Fecha_Actualizacion,Cadena_id,Dimension_ID, Dimension_Nombre)
-		                               Select Emp_id,id,Centro,nombre,padre_id,1,1,getdate(),Cadena_id,1,'Centro Costo'
+		                               Select Emp_id,id,Centro,nombre,padre_id,Nivel,1,getdate(),Cadena_id,1,'Centro Costo'
 		                               from " & cNombreTempCentros & "
 		                               Where cast(Padre_id as bigint)<>-1 ")
                     StrProcedimiento.Append(vbCrLf)
