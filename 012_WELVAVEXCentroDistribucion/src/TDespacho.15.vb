@@ -129,8 +129,7 @@ Partial Public Class TDespacho
 			mSQL.Data.TableName = "Facturado"
 			_Data.Tables.Add(mSQL.Data)
 		Else
-			' The error text comes from mQuery1 whichever part failed.
-			Throw New Exception(mQuery1.MSG_Error)
+			Throw New Exception(mSQL.MSG_Error)
 		End If
 	End Sub
 
