@@ -6,7 +6,7 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
 #End Region
 
     ''' <summary>
-    ''' Marks the external-service receipt row for this company, branch, register and number as
+    ''' Marks the approved ("AP") external-service receipt row for this company, branch, register and number as
     ''' "RE". A successful update that matches no row skips the Return True and ends with the
     ''' function's default False, the same as an error.
     ''' </summary>
@@ -22,6 +22,7 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Where(New WELVAVEX.AccesoDatos.TField("Caja_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_ID))
                 .Where(New WELVAVEX.AccesoDatos.TField("Tipo_Id"), 0, New WELVAVEX.AccesoDatos.TValue(3))
                 .Where(New WELVAVEX.AccesoDatos.TField("Recibo_Servicio_Externo"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Numero))
+                .Where(New WELVAVEX.AccesoDatos.TField("Servicio_Recibo_Estado"), 0, New WELVAVEX.AccesoDatos.TValue("AP"))
                 If .Execute Then
                     If .RowAfected > 0 Then
                         Return True
