@@ -120,6 +120,7 @@ Public Class TEnvioCorreo
                         ' MensajeError.
                         MensajeError = ""
                         vCorreo.Id = CLng(Row.Item("Consecutivo"))
+                        Id = vCorreo.Id
                         vCorreo.pEmp_Id = Row.Item("Emp_Id")
                         vCorreo.pTipoDoc_Id = Row.Item("TipoDoc_Id")
                         vCorreo.pSuc_Id = Row.Item("Suc_Id")

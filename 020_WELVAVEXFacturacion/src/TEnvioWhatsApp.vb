@@ -138,6 +138,7 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
                         ' A null in any of these columns makes the cast throw. The Catch below
                         ' then ends the batch and the remaining rows wait for the next run.
                         FilaEmail.Id = CLng(FilaTmp("Consecutivo"))
+                        Me.Id = FilaEmail.Id
                         FilaEmail.pEmp_Id = CShort(FilaTmp("Emp_Id"))
                         FilaEmail.pTipoDoc_Id = CShort(FilaTmp("TipoDoc_Id"))
                         FilaEmail.pSuc_Id = CShort(FilaTmp("Suc_Id"))
