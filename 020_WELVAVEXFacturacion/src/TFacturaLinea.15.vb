@@ -28,7 +28,7 @@ Partial Public Class TFacturaLinea
             Dim SqlJoin3 As Object
             Dim qrySqlMonederoCategoria As New TQuery(_Transaccion.Conexion)
 
-            SqlJoin1 = New TJoin(TTipoJoin.FullJoin, "Monedero_Plan_Sucursal", "B", True)
+            SqlJoin1 = New TJoin(TTipoJoin.InnerJoin, "Monedero_Plan_Sucursal", "B", True)
             With SqlJoin1
                 .Where(New TField("B", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
