@@ -180,10 +180,9 @@ Partial Public Class TFacturaLinea
 		Qry.From(New TFrom("Promocion_Patrocinador_Sucursal", "S", True))
 		Qry.From(New TFrom("Promocion_Patrocinador_Articulo", "A", True))
 		Qry.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-		' Both bounds are strict and Now includes the time of day. An end date stored at midnight
-		' stops matching from the start of that day.
+		' The end date is compared with today's date, so the promotion holds all of its last day.
 		Qry.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.Menor, New TValue(Now))
-		Qry.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.Mayor, New TValue(Now))
+		Qry.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
 		Qry.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
 		Qry.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
 		Qry.Where(New TField("S", "Promocion_Id"), OperadoresFiltros.Igual, New TField("P", "Promocion_Id"))
