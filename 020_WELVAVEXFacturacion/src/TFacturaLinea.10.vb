@@ -102,9 +102,8 @@ Partial Public Class TFacturaLinea
 
                         Tabla_Sustitutos = Buscar_Articulo_Info_Especifico(pEmp_id, pSuc_id, pBod_id, lstArticulos, pCliente_id, pVer_Incentivos, lstSustitutos)
 
-                        Tabla_Sustitutos.TableName = "Sustitutos"
-
                         If Not IsNothing(Tabla_Sustitutos) Then
+                            Tabla_Sustitutos.TableName = "Sustitutos"
 
                             ' Rows already in the table take this default, so each row records the
                             ' article it substitutes.
