@@ -369,7 +369,7 @@ Partial Public Class TFacturaLinea
             ' clock. Hour and weekday fields are only selected, not filtered, so callers must
             ' apply them.
             Query.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Now()))
-            Query.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Now()))
+            Query.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now())))
 
             Query.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
