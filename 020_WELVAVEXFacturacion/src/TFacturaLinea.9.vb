@@ -68,20 +68,44 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
             End With
 
+            ' Lowest priority value of the item's active alerts at the branch.
+            Dim vPrioridad As New TQuery(_Transaccion.Conexion)
+            With vPrioridad
+                .Selected(New TField("AA", "Articulo_Id"))
+                .Selected(New TMin(New TField("TA", "PV_Tipo_Alerta_Prioridad"), "PV_Tipo_Alerta_Prioridad"))
+                .From(New TFrom("PV_Alerta", "I", True))
+                .From(vJoin5)
+                .From(vJoin6)
+                .From(vJoin7)
+                .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                .Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
+                .Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
+                .Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+                .Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pArticulo_Id))
+            End With
+
+            Dim vJoinPrioridad As New TJoin(TTipoJoin.Innerjoin, vPrioridad, "P")
+            With vJoinPrioridad
+                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Igual, New TField("P", "Articulo_Id"))
+                .Where(New TField("TA", "PV_Tipo_Alerta_Prioridad"), OperadoresFiltros.Igual, New TField("P", "PV_Tipo_Alerta_Prioridad"))
+            End With
+
             'Prioridad del tipo de alerta por articulo
             Dim vAlerta1 As TQuery
             vAlerta1 = New TQuery(_Transaccion.Conexion)
 
             With vAlerta1
                 .Selected(New TField("AA", "Articulo_Id"))
-                ' Priority and alert id are each the minimum for the item, giving one alert id per
-                ' item to look up in PV_Alerta below.
+                ' Only alerts at the item's lowest priority value are kept, so the lowest alert id
+                ' comes from one of those alerts.
                 .Selected(New TMin(New TField("TA", "PV_Tipo_Alerta_Prioridad"), "PV_Tipo_Alerta_Prioridad"))
                 .Selected(New TMin(New TField("I", "PV_Alerta_Id"), "PV_Alerta_Id"))
                 .From(New TFrom("PV_Alerta", "I", True))
                 .From(vJoin5)
                 .From(vJoin6)
                 .From(vJoin7)
+                .From(vJoinPrioridad)
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                 .Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
                 ' Both date bounds are inclusive, so an alert is active on its first and last
