@@ -338,9 +338,9 @@ Partial Public Class TArticulo
                 Throw New Exception(SP.MSG_Error)
             Else
                 SP.Data.TableName = "Cosecutivo"
-                ' The result is also kept in _Data as "Cosecutivo". DataSet rejects a second table
-                ' with the same name, so a repeated call on the same _Data throws and ends in the
-                ' catch. An empty result set also throws at Rows(0).
+                ' The result is also kept in _Data as "Cosecutivo", replacing the one of an earlier
+                ' call. An empty result set throws at Rows(0).
+                If _Data.Tables.Contains("Cosecutivo") Then _Data.Tables.Remove("Cosecutivo")
                 _Data.Tables.Add(SP.Data)
                 Return SP.Data.Rows(0)("Valor")
             End If
