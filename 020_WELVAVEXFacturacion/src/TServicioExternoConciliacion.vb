@@ -409,6 +409,7 @@ Public Class TServicioExternoConciliacion
 
                 If Not .Execute Then
                     MENSAJES.Save_Msg(Me, .MSG_Error, "_UpdateServExternoConciliacion")
+                    Me._MsgError = .MSG_Error
                     Return False
                 End If
 
