@@ -427,11 +427,13 @@ Public Class TCatalogoConta
                 ' This line must run before the next one. Both look up the parent by _Cols.Padres,
                 ' and the next line replaces that account code with the parent's ID. A parent
                 ' found at level 2 gives 3, a parent not found gives 1 + 1 = 2, and a failed query
-                ' gives 0 + 1 = 1.
+                ' ends the insert with False.
+                _MsgError = ""
                 _Cols.Nivel = ListKey_CuentaSAP_Nivel() + 1
-                ' This is an empty string when the parent is missing or the query fails, and the
-                ' insert still goes ahead with it.
+                If _MsgError <> "" Then Return False
+                ' This is an empty string when the parent is missing.
                 _Cols.Padres = ListKey_CuentaSAP_Padres()
+                If _MsgError <> "" Then Return False
             End If
             lInsert.Table = "SAP_Catalogo"
             ' The ID is read from the current maximum just before the insert and is not reserved.
