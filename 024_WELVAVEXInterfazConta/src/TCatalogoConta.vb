@@ -589,8 +589,8 @@ Public Class TCatalogoConta
                                     lQueyr = Nothing
                                     Dim lUpdate As New TUpdate(_TransaccionLDCOM.Conexion)
                                     lUpdate.Table = TempTable
-                                    ' Every row with a parent becomes level 2, whatever its
-                                    ' parent's level, so a bulk load writes only levels 1 and 2.
+                                    ' Every row with a parent becomes level 2 here; the insert
+                                    ' loop then sets it to its parent's level plus one.
                                     lUpdate.SetValue("Nivel", New TValue(2))
                                     lUpdate.Where(New TField("Padre"), OperadoresFiltros.Distinto, New TValue("0"))
                                     If Not lUpdate.Execute Then
@@ -640,7 +640,7 @@ Public Class TCatalogoConta
                                                 ' inserted in the previous pass is found here, so
                                                 ' each pass can release the children of the rows
                                                 ' inserted before it.
-                                                lInsert.Append("  update " & TempTable & " set Padre_id = b.ID " &
+                                                lInsert.Append("  update " & TempTable & " set Padre_id = b.ID, Nivel = b.Nivel + 1 " &
                                                                 " from " & TempTable & " a inner join SAP_Catalogo b on a.Emp_id = b.Emp_id	and a.Cadena_id = b.Cadena_id and a.Padre = b.Cuenta")
                                                 lInsert.Append(vbCrLf)
                                                 lInsert.Append(" End ")
