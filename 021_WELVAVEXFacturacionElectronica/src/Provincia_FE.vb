@@ -223,8 +223,7 @@ Public Class TProvincia_FE
             Dim loSql As New TInsert(_Conexion)
             loSql.Table = "Provincia"
             With loSql
-                ' ExisteId returns False when its own query fails, so in that case the insert
-                ' is still attempted.
+                ' ExisteId throws when its own query fails, so the insert is not attempted.
                 If ExisteId() Then
                     Throw New Exception("El identificador de la provincia ya existe.")
                 End If
@@ -444,9 +443,9 @@ Public Class TProvincia_FE
             End If
 
         Catch ex As Exception
-            ' Errors are not logged through Save_Msg here; only _MsgError is set.
+            ' Errors are thrown to Insert, which logs them and returns False.
             _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 

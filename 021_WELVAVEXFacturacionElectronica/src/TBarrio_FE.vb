@@ -292,8 +292,8 @@ Public Class TBarrio_FE
 
 
     ''' <summary>
-    ''' Checks the full four-part key. A query failure returns False, the same as not found, and
-    ''' only the error text is kept in _MsgError.
+    ''' Checks the full four-part key. A query failure is thrown to Insert, which logs it and
+    ''' returns False.
     ''' </summary>
     Private Function ExisteId() As Boolean
         Try
@@ -312,7 +312,7 @@ Public Class TBarrio_FE
             End With
         Catch ex As Exception
             _MsgError = ex.Message
-            Return False
+            Throw
         End Try
     End Function
 End Class

@@ -284,10 +284,9 @@ Public Class TCanton_FE
         End If
       End With
     Catch ex As Exception
-      ' When the lookup fails this returns False, so Insert goes ahead as if the code were free,
-      ' and the message stays in MSG_Error.
+      ' When the lookup fails the error is thrown to Insert, which logs it and returns False.
       _MsgError = ex.Message
-      Return False
+      Throw
     End Try
   End Function
 
