@@ -342,6 +342,7 @@ Public Class TProvincia_FE
             ' the numeric order in Lista.
             loSql.OrdenBy(New TField("A", "IdProvincia"))
             If loSql.Open() Then
+                _Data.Tables.Clear()
                 _Data.Tables.Add(loSql.Data)
                 _MsgError = ""
                 _Cols.Initialize()

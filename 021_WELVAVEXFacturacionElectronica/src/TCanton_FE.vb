@@ -175,6 +175,7 @@ Public Class TCanton_FE
 
         .OrdenBy(New TField("A", "IdCanton"), TipoOrden.Ascendente)
         If .Open Then
+          _Data.Tables.Clear()
           _Data.Tables.Add(.Data)
           _MsgError = ""
           _Cols.Initialize()

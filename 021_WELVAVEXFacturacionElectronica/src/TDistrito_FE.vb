@@ -189,6 +189,7 @@ Public Class TDistrito_FE
             oSql.OrdenBy(New TField("A", "IdDistrito"))
 
             If oSql.Open = True Then
+                _Data.Tables.Clear()
                 _Data.Tables.Add(oSql.Data)
                 _MsgError = ""
                 _Cols.Initialize()
