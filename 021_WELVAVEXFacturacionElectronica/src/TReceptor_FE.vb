@@ -543,7 +543,8 @@ Public Class TReceptor_FE
     ''' <summary>
     ''' Tells whether a receptor with Col.NumIdentificacion_Con_Formato is already stored. When it
     ''' is, Col.Id takes that row's Id and the rest of Col stays as the caller set it, so Update
-    ''' then rewrites that row with the caller's data.
+    ''' then rewrites that row with the caller's data. A failed query is logged and thrown, so
+    ''' False means the receptor is absent.
     ''' </summary>
     Public Function ListKey_Con_Formato_Existe() As Boolean
         Try
@@ -559,14 +560,12 @@ Public Class TReceptor_FE
                 End If
                 Return False
             Else
-                Save_Msg(Me, _Select.MSG_Error, "ListKey_Con_Formato_Existe")
-                _MsgError = _Select.MSG_Error
-                Return False
+                Throw New Exception(_Select.MSG_Error)
             End If
         Catch Ex As Exception
             Save_Msg(Me, Ex.Message, "ListKey_Con_Formato_Existe")
             _MsgError = Ex.Message
-            Return False
+            Throw
         End Try
     End Function
 
