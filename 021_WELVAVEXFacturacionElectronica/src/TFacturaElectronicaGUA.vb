@@ -115,9 +115,8 @@ Public Class TFacturaElectronicaGUA
                     Datos = Nothing
                     Dim bExito As Boolean = Inserta_Factura_Electronica(dr("Emp_id"), dr("TipoDoc_id"), dr("Suc_id"), dr("Caja_id"), dr("Factura_id"), dr("Cola_Origen"))
                     Try
-                        ' Actualiza_Factura throws on an SQL error and triggers the rollback. The
-                        ' history insert and the queue delete only call Save_Msg on failure, so
-                        ' the commit still runs.
+                        ' Actualiza_Factura, the history insert and the queue update and delete
+                        ' throw on an SQL error and trigger the rollback.
                         Me._Transaccion.BeginTransaction()
 
                         If bExito Then
@@ -1586,7 +1585,7 @@ Public Class TFacturaElectronicaGUA
 
 
         If Not Ins_Bitacora.Execute Then
-            MENSAJES.Metodos.Save_Msg(Me, _MsgError, "Insertar_Cola_Histo")
+            Throw New Exception("Error al insertar. " & Ins_Bitacora.MSG_Error)
         End If
 
     End Sub
@@ -1604,7 +1603,7 @@ Public Class TFacturaElectronicaGUA
         Del_Bitacora.Where(New WELVAVEX.AccesoDatos.TField("Cola_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(pRow.Item("Cola_id")))
 
         If Not Del_Bitacora.Execute Then
-            MENSAJES.Metodos.Save_Msg(Me, _MsgError, "FE_Cola_Contingencia")
+            Throw New Exception("Error al actualizar. " & Del_Bitacora.MSG_Error)
         End If
     End Sub
 
@@ -1616,7 +1615,7 @@ Public Class TFacturaElectronicaGUA
         Del_Bitacora.Where(New WELVAVEX.AccesoDatos.TField("Cola_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(pRow.Item("Cola_id")))
         Del_Bitacora.Table = "FE_Cola_Contingencia"
         If Not Del_Bitacora.Execute Then
-            MENSAJES.Metodos.Save_Msg(Me, _MsgError, "Borra_Cola_Actual")
+            Throw New Exception("Error al borrar. " & Del_Bitacora.MSG_Error)
         End If
     End Sub
 
