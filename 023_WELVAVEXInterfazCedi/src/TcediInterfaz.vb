@@ -520,7 +520,7 @@ Public Class TCediInterfaz
                         End If
                     End If
                     If pDrControl.Table.Columns.Contains("Referencia4") Then
-                        If Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
+                        If Not IsDBNull(pDrControl("Referencia4")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
                             .Where(New TField("Referencia4"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia4")))
                         End If
                     End If
@@ -700,13 +700,13 @@ Public Class TCediInterfaz
                 .Item("Numero_Entrega") = pDrControl("Referencia2")
                 .Item("ID_Farmacia") = pDrControl("Referencia1")
                 If pDrControl.Table.Columns.Contains("Referencia3") Then
-                    If Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
+                    If Not IsDBNull(pDrControl("Referencia3")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
                         .Item("Numero_Solicitud") = pDrControl("Referencia3")
                     End If
                 End If
                 If pTipoIntercompany = "" Then
                     If pDrControl.Table.Columns.Contains("Referencia4") Then
-                        If Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
+                        If Not IsDBNull(pDrControl("Referencia4")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
                             .Item("Tipo_Pedido") = pDrControl("Referencia4")
                         End If
                     End If
@@ -723,12 +723,12 @@ Public Class TCediInterfaz
                 .Item("Referencia1") = pDrControl("Referencia1")
                 .Item("Referencia2") = pDrControl("Referencia2")
                 If pDrControl.Table.Columns.Contains("Referencia3") Then
-                    If Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
+                    If Not IsDBNull(pDrControl("Referencia3")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia3")) Then
                         .Item("Referencia3") = pDrControl("Referencia3")
                     End If
                 End If
                 If pDrControl.Table.Columns.Contains("Referencia4") Then
-                    If Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
+                    If Not IsDBNull(pDrControl("Referencia4")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
                         .Item("Referencia4") = pDrControl("Referencia4")
                     End If
                 End If
@@ -1032,7 +1032,7 @@ Public Class TCediInterfaz
                     End If
                 End If
                 If pDrControl.Table.Columns.Contains("Referencia4") Then
-                    If Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
+                    If Not IsDBNull(pDrControl("Referencia4")) AndAlso Not String.IsNullOrEmpty(pDrControl("Referencia4")) Then
                         .Where(New TField("Tipo_Pedido"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia4")))
                     End If
                 End If
