@@ -99,7 +99,6 @@ Partial Public Class TOrdenLocal
             v_Query1.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.diferente, New TValue(0))
             v_Query1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
             v_Query1.GroupBy("A", "Articulo_Id")
-            v_Query1.GroupBy("B", "Impuesto_Porcentaje")
 
             Dim v_Join2 As New TJoin(TTipoJoin.Inner, v_Query1, "temp")
             v_Join2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("temp", "Articulo_id"))
