@@ -1459,9 +1459,9 @@ Public Class TConteoEntrada
             End If
         End With
 
-        ' When the query cannot be opened, 1 is returned, the same as for a document with no
-        ' counts yet.
-        Return 1
+        ' A failed query raises an error instead of returning an id.
+        _MsgError = pConsultaMaximo.MSG_Error
+        Throw New Exception(pConsultaMaximo.MSG_Error)
 
     End Function
 #Region "Eliminar detalles de Conteo"
