@@ -308,7 +308,7 @@ Public Class TOrdenDetalle
 
     ''' <summary>
     ''' Returns the equivalent with the most recent Articulo_Fec_Actualizacion, or "" when there is
-    ''' none. If the query fails, the error text is returned in place of an id.
+    ''' none or when the query fails (the failure is logged).
     ''' </summary>
     Private Function Obtener_Equivalente(ByVal pEmp_Id As Integer, ByVal pArticulo_Id As String) As String
         With New TQuery(Me._Transaccion.Conexion)
@@ -321,7 +321,7 @@ Public Class TOrdenDetalle
 
             If Not .Open Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, .MSG_Error, "Obtener_Equivalente")
-                Return .MSG_Error
+                Return ""
             End If
             If .Data.Rows.Count > 0 Then
                 Return .Data.Rows(0).Item("Equivalente_Id")

@@ -226,8 +226,8 @@ Partial Public Class TOrdenLocal
 
     End Function
     ''' <summary>
-    ''' Returns the equivalent code most recently updated for the item, an empty string when it has
-    ''' none, or the query's error message when the query fails.
+    ''' Returns the equivalent code most recently updated for the item, or an empty string when it
+    ''' has none or the query fails (the failure is logged).
     ''' </summary>
     Private Function Obtener_Equivalente(pEmp_Id As Integer, pArticulo_Id As String) As String
         Dim cQuery As New TQuery(_Transaccion.Conexion)
@@ -252,8 +252,7 @@ Partial Public Class TOrdenLocal
 
         Else
             Save_Msg(Me, cQuery.MSG_Error, "Obtener_Equivalente")
-            ' The error text is returned in place of a code.
-            Return cQuery.MSG_Error
+            Return ""
         End If
 
     End Function
