@@ -1006,6 +1006,7 @@ Public Class TAjuste : Inherits TManagerTable
                 .From(New TFrom("Ajuste_Produccion_Detalle_Composicion", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pDr("Articulo_Id")))
                 .Where(New TField("A", "Ajuste_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Ajuste_Id))
                 If .Open AndAlso .RowCount > 0 Then
