@@ -446,6 +446,7 @@ Public Class TCalculoPreciosLocal
                 Update.SetValue("Detalle_Precio_Red6", New TValue(Det("Detalle_Precio_Red6")))
                 Update.SetValue("Detalle_Impuesto_Final6", New TValue(Det("Detalle_Impuesto_Final6")))
                 Update.SetValue("Detalle_Precio_Final6", New TValue(Det("Detalle_Precio_Final6")))
+                Update.SetValue("Detalle_Margen_Final6", New TValue(Det("Detalle_Margen_Final6")))
                 Update.SetValue("Detalle_Costo_Unitario", New TValue(Det("Detalle_Costo_Unitario")))
                 Update.SetValue("Detalle_Precio_Ext_Prop1", New TValue(Det("Detalle_Precio_Ext_Prop1")))
                 Update.SetValue("Detalle_Precio_Ext_Prop2", New TValue(Det("Detalle_Precio_Ext_Prop2")))
