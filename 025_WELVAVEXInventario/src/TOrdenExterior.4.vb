@@ -329,6 +329,10 @@ Partial Public Class TOrdenExterior
             End If
         Next
 
+        If IsNothing(cTbDescuentos) Then
+            cTbDescuentos = pQueryData.Clone
+            cTbDescuentos.TableName = "Descuentos"
+        End If
         Dim cView As New DataView(cTbDescuentos)
         cView.Sort = "Id"
 

@@ -50,6 +50,10 @@ Partial Public Class TOrdenLocal
                 Return False
             End If
         Next
+        If IsNothing(tblDescuentos) Then
+            tblDescuentos = pQueryData.Clone
+            tblDescuentos.TableName = "Descuentos"
+        End If
         DvImpMaster = New DataView(tblDescuentos)
         DvImpMaster.Sort = "Id"
         ' ToTable keeps the name "Descuentos", so the table can be found by name in _Data.
@@ -86,6 +90,10 @@ Partial Public Class TOrdenLocal
             End If
         Next
 
+        If IsNothing(tblImpuestos) Then
+            tblImpuestos = pQueryData.Clone
+            tblImpuestos.TableName = "Impuestos"
+        End If
         DvImpMaster = New DataView(tblImpuestos)
         DvImpMaster.Sort = "Id"
         _Data.Tables.Add(DvImpMaster.ToTable)
