@@ -154,7 +154,7 @@ Partial Public Class TBoletaExterior
             mDelete.Where(New TField("Boleta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
 
             If Not mDelete.Execute() Then
-                Throw New System.Exception(_MsgError)
+                Throw New System.Exception(mDelete.MSG_Error)
             End If
 
             _Transaccion.Commit()

@@ -434,7 +434,7 @@ Partial Public Class TBoletaLocal
             lConteos_Commits.Where(New WELVAVEX.AccesoDatos.TField("Boleta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Boleta_Id))
 
             If Not lConteos_Commits.Execute Then
-                Throw New Exception(_MsgError)
+                Throw New Exception(lConteos_Commits.MSG_Error)
             End If
 
             ' Loads approved counts still bound to this Boleta_Id into _Data as "Conteos"; the
