@@ -123,6 +123,12 @@ Public Class TCalculoPreciosLocal
 
                 If q.RowCount > 0 Then
 
+                    _MsgError = ""
+                    Dim Detalle As DataTable = Consultar_Detalle_Precios()
+                    If Detalle Is Nothing Then
+                        If _MsgError <> "" Then Return False
+                        Detalle = New DataTable("Detalle")
+                    End If
                     ' Clear runs only after the header query found rows, so a failed or empty
                     ' lookup leaves previously loaded data in place.
                     Clear()
@@ -131,10 +137,8 @@ Public Class TCalculoPreciosLocal
                     q.Data.TableName = "Encabezado"
 
                     _Data.Tables.Add(q.Data)
-                    ' For a slip without price lines, Consultar_Detalle_Precios returns Nothing.
-                    ' Adding Nothing to the table collection throws ArgumentNullException, which
-                    ' the Catch turns into a False return.
-                    _Data.Tables.Add(Consultar_Detalle_Precios)
+                    ' For a slip without price lines, an empty "Detalle" table is added.
+                    _Data.Tables.Add(Detalle)
 
                     Return True
 
