@@ -122,8 +122,9 @@ Public Class TEtiqueta
                     _MsgError = "No hay detalle"
                 End If
             Else
-                ' Unlike ListarDatos, an open failure leaves _Eof and _MsgError with their earlier
-                ' values.
+                ' As in ListarDatos, an open failure clears _Eof and _MsgError takes the query's error.
+                _Eof = False
+                _MsgError = pSql.MSG_Error
                 Save_Msg(Me, pSql.MSG_Error, "ListarDetalle")
             End If
             Return Nothing
