@@ -181,8 +181,8 @@ Public Class TAXBXS
                     End If
                 Else
                     ' The caller's company and branch pair has no Sucursal row.
-                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, "No Existe la Cadena", "List")
-                    _MsgError = Consulta.MSG_Error
+                    WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, "No Existe la Sucursal", "List")
+                    _MsgError = "No Existe la Sucursal"
                     Return False
                 End If
             Else
