@@ -35,7 +35,7 @@ Partial Public Class TMovimiento
 
     ''' <summary>
     ''' Numbers run per company, branch and warehouse as the highest Mov_Id plus one, e.g. a maximum
-    ''' of 41 gives 42. A NULL maximum (no movements yet) or a failed query gives 1.
+    ''' of 41 gives 42. A NULL maximum (no movements yet) gives 1; a failed query raises its error.
     ''' </summary>
     Protected Overrides Function GetNext_Identity() As Int64
 
@@ -61,7 +61,7 @@ Partial Public Class TMovimiento
 
             Return cId
 
-        Else : Return 1
+        Else : Throw New Exception(cSql.MSG_Error)
         End If
 
     End Function
