@@ -80,4 +80,20 @@ Public Class Mends86H7Tests
     Public Sub Inv_Demanda_Insert_SinTablas_NoEsError()
         Assert.Equal("", New WCFInventarioAux().Inv_Demanda_Insert(Token(), Empresa(), 1, New DataSet()))
     End Sub
+
+    ' A sale that no return points at is found by its key: the header is read with its line, not
+    ' dropped for want of a return row.
+    <Fact>
+    Public Sub Factura_ListKey_SinVerficarSaldo_VentaSinDevolucion_SeEncuentra()
+        Dim vLlave = Token()
+        Dim vEmp = Empresa()
+        Dim vFactura = New Random().Next(1, 1000000)
+        Assert.Equal("", New WCFCatalogoAux().AXB_Insert(vLlave, New TRegArticuloXBodega With {.Emp_Id = vEmp, .Suc_Id = 1, .Bodega_Id = 3, .Articulo_Id = "A-" & vEmp, .Existencia = 10, .Activo = True}))
+        Assert.Equal("", New WCFFacturacion().Factura_Insert(vLlave, FacturaInsertTests.Venta(vEmp, vFactura, 4)))
+
+        Dim vDatos = New WCFInventarioAux().Factura_ListKey_SinVerficarSaldo(vLlave, vEmp, CType(1, TTipoDoc), 1, 2, vFactura)
+        Assert.NotNull(vDatos)
+        Assert.Equal(1, vDatos.Tables("Encabezado").Rows.Count)
+        Assert.Equal(113.0, CDbl(vDatos.Tables("Encabezado").Rows(0)("Factura_Total")))
+    End Sub
 End Class
