@@ -269,11 +269,14 @@ Partial Public Class TMovimiento
                     ' The movement row takes its date from Fecha_Expiracion, then from
                     ' Fecha_Vencimiento when Fecha_Expiracion is empty, then from
                     ' Lote_Fecha_Vencimiento when neither column exists. If Fecha_Expiracion is
-                    ' empty, the row needs a Fecha_Vencimiento value, or the conversion throws and
-                    ' the method returns False.
+                    ' empty and Fecha_Vencimiento is missing or empty, the date is 1900-01-01.
                     If _Data.Tables("DataMatrix").Columns.Contains("Fecha_Expiracion") Then
                         If dr_Art("Fecha_Expiracion").ToString = "" Then
-                            FechaVenc = dr_Art("Fecha_Vencimiento")
+                            If _Data.Tables("DataMatrix").Columns.Contains("Fecha_Vencimiento") AndAlso dr_Art("Fecha_Vencimiento").ToString <> "" Then
+                                FechaVenc = dr_Art("Fecha_Vencimiento")
+                            Else
+                                FechaVenc = New DateTime(1900, 1, 1)
+                            End If
                         Else
                             FechaVenc = dr_Art("Fecha_Expiracion")
                         End If
@@ -310,7 +313,7 @@ Partial Public Class TMovimiento
                                 ' Express movements shift the reserved quantity. For 4 units, -4
                                 ' is queued at the source and +4 at the destination.
                                 Insertar_Cola_Comprometido(_Cols.Suc_Id, _Cols.Bodega_Id, dr_Art("Articulo_Id"), nCantidad * -1, "TEA")
-                                Insertar_Cola_Comprometido(_Cols.Suc_Destino, _Cols.Bodega_Destino, dr_Art("Articulo_Id"), dr_Art("Cantidad"), "TEF")
+                                Insertar_Cola_Comprometido(_Cols.Suc_Destino, _Cols.Bodega_Destino, dr_Art("Articulo_Id"), nCantidad, "TEF")
                             End If
                         End If
                         Detalle_Id = Detalle_Id + 1
