@@ -266,7 +266,7 @@ Partial Public Class TMovimiento
     End Function
 
     ''' <summary>
-    ''' Deletes detail lines and then the header with no transaction of its own. If the header
+    ''' Deletes lot lines, detail lines and then the header with no transaction of its own. If the header
     ''' delete fails, the detail delete is already done on the caller's connection.
     ''' </summary>
     Public Function RemoveSinTrans() As Boolean
@@ -275,6 +275,10 @@ Partial Public Class TMovimiento
 
             Dim razon As String = ValidaEstadoMovimiento()
             If razon <> "" Then Throw New Exception(razon)
+
+            If Not Me.BorrarDetalle_Lotes() Then
+                Throw New Exception(_MsgError)
+            End If
 
             If Me.BorrarDetalle Then
                 If Not Me.BorrarEncabezado Then
@@ -371,6 +375,7 @@ Partial Public Class TMovimiento
 				End If
 			Else
 				Save_Msg(Me, dtDato.MSG_Error, "ListKey")
+				_MsgError = dtDato.MSG_Error
 				Return False
 			End If
 		Catch ex As Exception
