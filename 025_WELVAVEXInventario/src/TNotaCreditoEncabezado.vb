@@ -1246,7 +1246,9 @@ Public Class TNotaCreditoEncabezado
 
                     End If
                 Else
-                    Return True
+                    Metodos.Save_Msg(Me, .MSG_Error, "CargaDetalle_Boletas")
+                    _MsgError = .MSG_Error
+                    Return False
                 End If
             End With
         Catch ex As Exception
