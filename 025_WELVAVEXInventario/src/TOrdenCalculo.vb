@@ -1516,7 +1516,7 @@ Public Class TOrdenCalculo
 
     Private Sub LlenarValoresNauca()
         Me._ColsNauca.Initialize()
-        Dim mRow As DataRow = Me._Data.Tables(0).Rows(0)
+        Dim mRow As DataRow = Me._Data.Tables(Me._Data.Tables.Count - 1).Rows(0)
 
         Me._ColsNauca.Emp_Id = mRow.Item("Emp_Id")
         Me._ColsNauca.Nauca_Id = mRow.Item("Nauca_Id")
