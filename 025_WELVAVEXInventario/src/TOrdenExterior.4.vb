@@ -153,11 +153,11 @@ Partial Public Class TOrdenExterior
                 Return 1
             Else
                 ' Numbering is per company and branch: a highest Orden_Id of 41 yields 42. An
-                ' empty table yields 1, and so does a failed query.
+                ' empty table yields 1, and a failed query raises an exception.
                 Return cQuery.Data.Rows(0).Item("Maximo") + 1
             End If
         Else
-            Return 1
+            Throw New Exception(cQuery.MSG_Error)
         End If
     End Function
 
@@ -169,6 +169,7 @@ Partial Public Class TOrdenExterior
         Dim cDtImpuestos As DataSet = Nothing
         For Each drow As DataRow In _Data.Tables(0).Rows
             cTabla = Cargar_Impuestos(pParam.Empresa, pParam.Sucursal, drow.Item("Articulo_ID"), drow.Item("Detalle_Costo_Bruto"))
+            If IsNothing(cTabla) Then Return False
             If IsNothing(cDtImpuestos) Then
                 cTabla.TableName = "Impuestos"
                 cDtImpuestos = New DataSet("Impuestos")
