@@ -164,17 +164,17 @@ Partial Public Class TOrdenExterior
                                     Next
                                 Else
                                     vEtiqueta = CType(vRow("Etiquetas"), String)
-                                    Select Case vEtiqueta
+                                    Select Case vEtiqueta.ToUpper
                                         Case "[OBSERVACION]"
                                             vHtml = vHtml.Replace(vEtiqueta, _Observacion)
                                         Case "[SUBTOTAL]"
-                                            vHtml = vHtml.Replace(vEtiqueta, CStr(_CBTotal))
+                                            vHtml = vHtml.Replace(vEtiqueta, Format(_CBTotal, "###,##0.00"))
                                         Case "[DESCTOTAL]"
-                                            vHtml = vHtml.Replace(vEtiqueta, CStr(_DescTotal))
+                                            vHtml = vHtml.Replace(vEtiqueta, Format(_DescTotal, "###,##0.00"))
                                         Case "[IMPUESTOTOTAL]"
-                                            vHtml = vHtml.Replace(vEtiqueta, CStr(_ImpuestoTotal))
+                                            vHtml = vHtml.Replace(vEtiqueta, Format(_ImpuestoTotal, "###,##0.00"))
                                         Case "[TOTAL]"
-                                            vHtml = vHtml.Replace(vEtiqueta, CStr(_CNTotal))
+                                            vHtml = vHtml.Replace(vEtiqueta, Format(_CNTotal, "###,##0.00"))
                                     End Select
 
                                 End If
