@@ -56,7 +56,9 @@ Partial Public Class TOrdenExterior
 
             ' Must run before the dollar cost is computed, since that line reads _ParamEmpresa
             ' and _Moneda_Tipo_Cambio.
-            Cargar_Moneda()
+            If Not Cargar_Moneda() Then
+                Return False
+            End If
 
             ActualizaEncabezado = New TUpdate(_Transaccion.Conexion)
             With ActualizaEncabezado
@@ -302,14 +304,19 @@ Partial Public Class TOrdenExterior
     ''' </summary>
     Private Function Cargar_Moneda() As Boolean
         Dim Emp As New Welvavex.Parametros.TParametrosEmpresa(_Transaccion.Conexion)
-        ' _ParamEmpresa is only replaced when Load succeeds; otherwise the value from an
-        ' earlier call is kept.
+        ' _ParamEmpresa is only replaced when Load succeeds; otherwise the error is recorded
+        ' and False is returned.
         If Emp.Load(_Cols.Emp_Id) Then
             _ParamEmpresa = Emp.Param
+        Else
+            _MsgError = "No se pudieron cargar los parametros de la empresa " & _Cols.Emp_Id.ToString()
+            Save_Msg(Me, _MsgError, "Cargar_Moneda")
+            Return False
         End If
         _Moneda_Tipo_Cambio = New WELVAVEX.Catalogos.TMonedaCambio(_Transaccion.Conexion)
         ' The rate is looked up for Now and for the company's dollar currency.
         _Moneda_Tipo_Cambio.Devuelve_Diferencial(_Cols.Emp_Id, Now, _ParamEmpresa.Moneda_Dolar)
+        Return True
     End Function
     ''' <summary>
     ''' Returns the stored Orden_Estado of the order. An empty string means no row was found,
