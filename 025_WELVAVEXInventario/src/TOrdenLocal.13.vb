@@ -156,17 +156,17 @@ Partial Public Class TOrdenLocal
                                     Next
                                 Else
                                     Etiqueta = CStr(Renglon("Etiquetas"))
-                                    Select Case Etiqueta
+                                    Select Case Etiqueta.ToUpper
                                         Case "[OBSERVACION]"
                                             Seccion = Seccion.Replace(Etiqueta, _Observacion)
                                         Case "[SUBTOTAL]"
-                                            Seccion = Seccion.Replace(Etiqueta, CStr(_CBTotal))
+                                            Seccion = Seccion.Replace(Etiqueta, Format(_CBTotal, "###,##0.00"))
                                         Case "[DESCTOTAL]"
-                                            Seccion = Seccion.Replace(Etiqueta, CStr(_DescTotal))
+                                            Seccion = Seccion.Replace(Etiqueta, Format(_DescTotal, "###,##0.00"))
                                         Case "[IMPUESTOTOTAL]"
-                                            Seccion = Seccion.Replace(Etiqueta, CStr(_ImpuestoTotal))
+                                            Seccion = Seccion.Replace(Etiqueta, Format(_ImpuestoTotal, "###,##0.00"))
                                         Case "[TOTAL]"
-                                            Seccion = Seccion.Replace(Etiqueta, CStr(_CNTotal))
+                                            Seccion = Seccion.Replace(Etiqueta, Format(_CNTotal, "###,##0.00"))
                                     End Select
                                 End If
                                 Respuesta += Seccion & vbCr
