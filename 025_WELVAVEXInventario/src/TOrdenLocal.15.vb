@@ -178,7 +178,7 @@ Partial Public Class TOrdenLocal
                 Tb_Detalle_Conteo.GroupBy("", "Suc_id")
                 Tb_Detalle_Conteo.GroupBy("", "Articulo_Id")
                 Tb_Detalle_Conteo.GroupBy("", "Conteo_Documento")
-                Dim join_Detalle_Conteo As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.leftjoin, Tb_Detalle_Conteo, "B")
+                Dim join_Detalle_Conteo As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.rightjoin, Tb_Detalle_Conteo, "B")
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
