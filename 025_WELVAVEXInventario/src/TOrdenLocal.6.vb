@@ -323,6 +323,10 @@ Partial Public Class TOrdenLocal
             If Qy.Execute() Then
 
                 Return True
+            Else
+                Save_Msg(Me, Qy.MSG_Error, "Modificar_Estado_Interfaz")
+                _MsgError = Qy.MSG_Error
+                Return False
             End If
 
         Catch ex As Exception
@@ -385,6 +389,10 @@ Partial Public Class TOrdenLocal
 
                 Return True
 
+            Else
+                Save_Msg(Me, Qy.MSG_Error, "Insertar_Descuentos_Boleta_Local_Compra_Dirigida")
+                _MsgError = Qy.MSG_Error
+                Return False
             End If
 
         Catch ex As Exception
