@@ -104,9 +104,9 @@ Partial Public Class TOrdenLocal
             If mQry.Open Then
                 If mQry.RowCount > 0 Then
                     _Data.Tables.Add(mQry.Data)
-                    ' Reads table 0 of _Data, which is this query's result only when _Data
-                    ' held no tables before the call.
-                    Dim mRow As DataRow = _Data.Tables(0).Rows(0)
+                    ' Reads the row from this query's own result, whatever _Data held
+                    ' before the call.
+                    Dim mRow As DataRow = mQry.Data.Rows(0)
                     If Not (mRow.Item("Pedido_Id") = 0) Then
                         mTipo = CType(mRow.Item("Pedido_Id"), Integer)
                     End If
