@@ -45,9 +45,9 @@ Partial Public Class TOrdenLocal
             .Columns.Add(New DataColumn("Orden_Usuario_Anula", Type.GetType("System.Int32")))
             .Columns.Add(New DataColumn("Orden_Tipo_Transito", Type.GetType("System.Int32")))
             .Columns.Add(New DataColumn("Prov_distribuye", Type.GetType("System.Boolean")))
-            .Columns.Add(New DataColumn("Orden_Fecha_Entrada_Estimada", Type.GetType("System.Datetime")))
+            .Columns.Add(New DataColumn("Orden_Fecha_Entrada_Estimada", Type.GetType("System.DateTime")))
             .Columns.Add(New DataColumn("Orden_Descuento_Financiero", Type.GetType("System.Double")))
-            .Columns.Add(New DataColumn("Orden_Dias_Descuento_Financiero", Type.GetType("System.Short")))
+            .Columns.Add(New DataColumn("Orden_Dias_Descuento_Financiero", Type.GetType("System.Int16")))
         End With
 
         With pDetalle
