@@ -262,6 +262,7 @@ Partial Public Class TPedido
                             If Not .Execute() Then
                                 Metodos.Save_Msg(Me, Sp.MSG_Error, "Asignar_Preparador")
                                 _MsgError = Sp.MSG_Error
+                                _Transaccion.RollBack()
                                 Return False
                             End If
 
@@ -289,6 +290,7 @@ Partial Public Class TPedido
                             If Not .Execute() Then
                                 Metodos.Save_Msg(Me, Sp.MSG_Error, "Asignar_Preparador")
                                 _MsgError = Sp.MSG_Error
+                                _Transaccion.RollBack()
                                 Return False
                             End If
 
@@ -303,12 +305,14 @@ Partial Public Class TPedido
 
                 Else
                     _MsgError = "Usuario o contraseña inválida"
+                    _Transaccion.RollBack()
                     Return False
                 End If
 
 
             Else
                 _MsgError = "Pedido no existe o ya fue aplicado"
+                _Transaccion.RollBack()
                 Return False
             End If
 
@@ -353,7 +357,7 @@ myError:
                 .Param(New TValue(pCliente_id), TTipoParamSP.In)
 
                 If Not .Execute() Then
-                    Metodos.Save_Msg(Me, "ListaPedidosPendientes", .MSG_Error)
+                    Metodos.Save_Msg(Me, .MSG_Error, "ListaPedidosPendientes")
                     _MsgError = .MSG_Error
                     Return False
                 End If
@@ -361,6 +365,10 @@ myError:
                 .Data.TableName = "Pedidos"
 
                 ' _Data is not cleared first, so tables from earlier calls stay next to "Pedidos".
+                ' An earlier "Pedidos" table is replaced.
+                If _Data.Tables.Contains("Pedidos") Then
+                    _Data.Tables.Remove("Pedidos")
+                End If
                 _Data.Tables.Add(.Data)
 
                 Return True
