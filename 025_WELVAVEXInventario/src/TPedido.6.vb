@@ -138,7 +138,7 @@ Partial Public Class TPedido
             ' Codes listed as equivalents are resolved to their main Articulo_Id before any
             ' lookup. This must run before the existence, supplier and stock checks, which all
             ' join on Articulo_Id.
-            Dim JoinEquivale As New TJoin(TTipoJoin.LeftJoin, "Articulo_Equivalente", "B")
+            Dim JoinEquivale As New TJoin(TTipoJoin.Join, "Articulo_Equivalente", "B")
             JoinEquivale.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             JoinEquivale.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.Igual, New TField("A", "Cod_Articulo"))
 
@@ -151,7 +151,7 @@ Partial Public Class TPedido
             If sqlEquivale.Execute = False Then Throw New Exception(sqlEquivale.MSG_Error)
             sqlEquivale = Nothing
 
-            Dim Join1 As New TJoin(TTipoJoin.Join, "Articulo", "B")
+            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
             Join1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
@@ -161,7 +161,7 @@ Partial Public Class TPedido
             SqlNoExiste.From(New TFrom(Temp_PedidoCedi, "A"))
             SqlNoExiste.From(Join1)
             SqlNoExiste.Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-            SqlNoExiste.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es, New TValue("NULL"))
+            SqlNoExiste.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
             If SqlNoExiste.Execute = False Then Throw New Exception(SqlNoExiste.MSG_Error)
             SqlNoExiste = Nothing
 
@@ -195,7 +195,7 @@ Partial Public Class TPedido
 
             ' The article must be available (AxPA_Disponible = 1) from the selected supplier and
             ' agency.
-            Dim Join4 As New TJoin(TTipoJoin.Join, "Articulo_x_Proveedor_Agencia", "B")
+            Dim Join4 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Proveedor_Agencia", "B")
             Join4.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join4.Where(New TField("B", "Prov_id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
             Join4.Where(New TField("B", "Agencia_id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
@@ -208,13 +208,13 @@ Partial Public Class TPedido
             SqlPrvCedi.From(New TFrom(Temp_PedidoCedi, "A"))
             SqlPrvCedi.From(Join4)
             SqlPrvCedi.Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-            SqlPrvCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es, New TValue("NULL"))
+            SqlPrvCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
             If SqlPrvCedi.Execute = False Then Throw New Exception(SqlPrvCedi.MSG_Error)
             SqlPrvCedi = Nothing
 
 
             If Param.Cadena = Tabla_Id Then
-                Dim Join77 As New TJoin(TTipoJoin.Join, "Articulo_x_Sucursal", "B")
+                Dim Join77 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "B")
                 Join77.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join77.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
                 Join77.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
@@ -225,7 +225,7 @@ Partial Public Class TPedido
                 SqlNoPerteneceCedi.From(New TFrom(Temp_PedidoCedi, "A"))
                 SqlNoPerteneceCedi.From(Join77)
                 SqlNoPerteneceCedi.Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                SqlNoPerteneceCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es, New TValue("NULL"))
+                SqlNoPerteneceCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
                 If SqlNoPerteneceCedi.Execute = False Then Throw New Exception(SqlNoPerteneceCedi.MSG_Error)
                 SqlNoPerteneceCedi = Nothing
             End If
@@ -242,7 +242,7 @@ Partial Public Class TPedido
             SqlNoPerteneceBod.From(New TFrom(Temp_PedidoCedi, "A"))
             SqlNoPerteneceBod.From(Join5)
             SqlNoPerteneceBod.Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-            SqlNoPerteneceBod.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es, New TValue("NULL"))
+            SqlNoPerteneceBod.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
             If SqlNoPerteneceBod.Execute = False Then Throw New Exception(SqlNoPerteneceBod.MSG_Error)
             SqlNoPerteneceBod = Nothing
 
@@ -273,12 +273,12 @@ Partial Public Class TPedido
                 SqlSuficientesExis.From(New TFrom(Temp_PedidoCedi, "A"))
                 SqlSuficientesExis.From(Join5)
                 SqlSuficientesExis.Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                SqlSuficientesExis.Where(New TField("A", "Cantidad"), OperadoresFiltros.Es, New TField("B", "Existencia_Cedi"))
+                SqlSuficientesExis.Where(New TField("A", "Cantidad"), OperadoresFiltros.Mayor, New TField("A", "Existencia_Cedi"))
                 If SqlSuficientesExis.Execute = False Then Throw New Exception(SqlSuficientesExis.MSG_Error)
                 SqlSuficientesExis = Nothing
             End If
 
-            Dim Join6 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "B")
+            Dim Join6 As New TJoin(TTipoJoin.Join, "Articulo_x_Compra", "B")
             Join6.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join6.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             Join6.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Bodega))
