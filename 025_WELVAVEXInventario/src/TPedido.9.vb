@@ -212,7 +212,7 @@ Partial Public Class TPedido
             _Query.From(New TFrom("Pedido_Encabezado", "A", True))
             _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             _Query.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            _Query.Where(New TField("Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            _Query.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
             _Query.Where(New TField("CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
             If _Query.Open = True Then
                 If _Query.RowCount > 0 Then
