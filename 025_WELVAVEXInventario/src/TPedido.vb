@@ -121,7 +121,7 @@ Partial Public Class TPedido
 							Return True
 						End If
 					Else
-						Return True
+						Return False
 					End If
 				Else
 					Return False
