@@ -296,9 +296,9 @@ Public Class TPedidoEspecial
 
             If Not IsNothing(_Data) Then
 
-                ' When the first table has no rows, this fails with "No hay detalle". Insert and
+                ' When the "Detalle" table has no rows, this fails with "No hay detalle". Insert and
                 ' Modify then roll back.
-                If _Data.Tables(0).Rows.Count > 0 Then
+                If _Data.Tables("Detalle").Rows.Count > 0 Then
 
                     Dim row As DataRow = Nothing
 

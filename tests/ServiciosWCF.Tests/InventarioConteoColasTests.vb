@@ -89,6 +89,7 @@ Public Class InventarioConteoColasTests
         vDetalle.Columns.Add("Articulo_Id") : vDetalle.Columns.Add("Articulo_Nombre") : vDetalle.Columns.Add("Detalle_TipoLinea") : vDetalle.Columns.Add("Detalle_Cantidad", GetType(Double))
         vDetalle.Rows.Add("A-1", "Arroz", "N", 2.0)
         Dim vLlave = Token()
+        Articulo(vLlave, vEmp, "A-1", 0)
         Dim vServicio As New WCFInventarioAux()
         Assert.Equal("ID:1", vServicio.Pedidos_Esp_Insert(vLlave, vPedido))
 
