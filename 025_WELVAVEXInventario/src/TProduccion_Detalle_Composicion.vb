@@ -53,14 +53,13 @@ Public Class TProduccion_Detalle_Composicion
                     .Into("Articulo_Id_Primario", New TValue(mRow("Articulo_Id_Primario")))
                     .Into("Ajuste_Id", New TValue(_Cols.Ajuste_Id))
                     .Into("Ajuste_Cantidad", New TValue(mRow("Ajuste_Cantidad")))
-                    If .Execute Then
-                        Return True
-                    Else
+                    If Not .Execute Then
                         _MsgError = .MSG_Error
                         Return False
                     End If
                 End With
             Next
+            Return True
         Catch ex As Exception
             _MsgError = ex.Message
             Return False
@@ -128,6 +127,7 @@ Public Class TProduccion_Detalle_Composicion
             With Q
                 .Selected(New TField("A", "Emp_Id"))
                 .Selected(New TField("A", "Suc_Id"))
+                .Selected(New TField("A", "Bodega_Id"))
                 .Selected(New TField("A", "Ajuste_Id"))
                 .Selected(New TField("A", "Detalle_Id"))
                 .Selected(New TField("A", "Composicion_Id"))
