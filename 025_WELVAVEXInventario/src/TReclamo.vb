@@ -567,6 +567,8 @@ Public Class TReclamo
                             _MsgError = "La cantidad nueva del reclamo no puede superar la cantidad actual"
                             Return False
                         End If
+                        ' The split amount takes the sign of the original line.
+                        _Cols.Cantidad_Reclamo = Math.Sign(CDec(.Data.Rows(0)("Cantidad_Reclamo"))) * Math.Abs(_Cols.Cantidad_Reclamo)
                     End If
                 Else
                     Throw New Exception(.MSG_Error)
