@@ -479,7 +479,7 @@ Public Class TGuiaTransportistaEncabezado
 
             Dim Upd As New TUpdate(_Transaccion.Conexion)
             Upd.Table = "Inv_Guia_Transportista_Encabezado"
-            Upd.SetValue("Guia_Estado", New TValue("'IM'"))
+            Upd.SetValue("Guia_Estado", New TValue("IM"))
             ' GETDATE() is passed as a field, so the database server's clock is stored rather than
             ' a client value.
             Upd.SetValue("Guia_Fecha_Imprime", New TField("GETDATE()"))
