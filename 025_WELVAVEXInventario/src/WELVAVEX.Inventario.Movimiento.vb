@@ -78,7 +78,7 @@ Partial Public Class TMovimiento
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Costo_Bruto_Unitario", System.Type.GetType("System.Double")))
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Costo_Unitario", System.Type.GetType("System.Double")))
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Precio_Unitario", System.Type.GetType("System.Double")))
-        Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_SubTotal", System.Type.GetType("System.String")))
+        Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_SubTotal", System.Type.GetType("System.Double")))
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Costo_Unitario_Ant", System.Type.GetType("System.Double")))
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Costo_Bruto_Anterior", System.Type.GetType("System.Double")))
         Me._Detalle.Columns.Add(New Data.DataColumn("Detalle_Estado", System.Type.GetType("System.String")))
