@@ -74,7 +74,7 @@ Partial Public Class TOrdenLocal
             ' This column is optional in the incoming data. When it is absent or empty it is left
             ' out of the INSERT, so the table's own default or NULL applies.
             If _row.Table.Columns.Contains("Orden_Estado_Interfaz") _
-                        AndAlso Not String.IsNullOrEmpty(CStr(_row("Orden_Estado_Interfaz"))) Then
+                        AndAlso Not String.IsNullOrEmpty(Convert.ToString(_row("Orden_Estado_Interfaz"))) Then
                 _Sql.Into("Orden_Estado_Interfaz", New TValue(_row.Item("Orden_Estado_Interfaz")))
             End If
             ' On failure the error is logged and kept in _MsgError, and False is returned. The
