@@ -65,6 +65,7 @@ Namespace WELVAVEX.PlanLealtad
                 Modificar.SetValue("Laboratorio_Id", New TValue(_Cols.Laboratorio_Id))
                 Modificar.SetValue("MTXL_Tarjeta", New TValue(_Cols.MTXL_Tarjeta))
                 Modificar.SetValue("MTXL_Fec_Actualizacion", New TField("Getdate()"))
+                Modificar.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 Modificar.Where(New TField("MonederoTarj_Id"), OperadoresFiltros.Igual, New TValue(_Cols.MonederoTarj_Id))
                 Modificar.Where(New TField("Laboratorio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Laboratorio_Id))
 
