@@ -90,7 +90,7 @@ Namespace WELVAVEX.PlanLealtad
 							Select Case MyRow("Etiquetas").ToString.ToLower
 
 								Case "[Mensaje]".ToString.ToLower
-									pHTMLData &= MyRow("Html").ToString.ToLower.Replace("[Mensaje]".ToLower, pMensaje)
+									pHTMLData &= Microsoft.VisualBasic.Strings.Replace(MyRow("Html").ToString, "[Mensaje]", pMensaje, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
 							End Select
 						Else
@@ -129,10 +129,10 @@ Namespace WELVAVEX.PlanLealtad
                             Select Case MyRow("Etiquetas").ToString.ToLower
 
                                 Case "[Mensaje]".ToString.ToLower
-                                    pHTMLData &= MyRow("Html").ToString.ToLower.Replace("[Mensaje]".ToLower, pMensaje)
+                                    pHTMLData &= Microsoft.VisualBasic.Strings.Replace(MyRow("Html").ToString, "[Mensaje]", pMensaje, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
                                 Case "[Asunto]".ToString.ToLower
-                                    pHTMLData &= MyRow("Html").ToString.ToLower.Replace("[Asunto]".ToLower, pAsunto)
+                                    pHTMLData &= Microsoft.VisualBasic.Strings.Replace(MyRow("Html").ToString, "[Asunto]", pAsunto, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
                             End Select
                         Else
@@ -219,10 +219,10 @@ Namespace WELVAVEX.PlanLealtad
                             Select Case MyRow("Etiquetas").ToString.ToLower
 
                                 Case "[Mensaje]".ToString.ToLower
-                                    pHTMLData &= MyRow("Html").ToString.ToLower.Replace("[Mensaje]".ToLower, pMensaje)
+                                    pHTMLData &= Microsoft.VisualBasic.Strings.Replace(MyRow("Html").ToString, "[Mensaje]", pMensaje, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
                                 Case "[Asunto]".ToString.ToLower
-                                    pHTMLData &= MyRow("Html").ToString.ToLower.Replace("[Asunto]".ToLower, pAsunto)
+                                    pHTMLData &= Microsoft.VisualBasic.Strings.Replace(MyRow("Html").ToString, "[Asunto]", pAsunto, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
                                 Case "[Cliente_Nombre]".ToString.ToLower
                                     pHTMLData &= MyRow("Html").ToString.Replace("[Cliente_Nombre]", System.Net.WebUtility.HtmlEncode(pSocio_Nombre))
