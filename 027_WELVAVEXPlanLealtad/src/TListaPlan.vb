@@ -75,6 +75,7 @@ Namespace WELVAVEX.PlanLealtad
                 Dim pSql As New TDelete(Me._Transaccion.Conexion)
                 pSql.Table = "Monedero_Plan_" & _Cols.Tipo_Lista
                 pSql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                pSql.Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))
                 If _Cols.Tipo_Lista = "Departamento" Then
                     pSql.Where(New TField("Depto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Liga_Id))
                 Else
@@ -164,7 +165,7 @@ Namespace WELVAVEX.PlanLealtad
             Try
                 For Each regPlan_Articulo As TRegListaPlan In pLstArticulosPlan
                     Dim pSql As New TInsert(Me._Transaccion.Conexion)
-                    regPlan_Articulo.Consecutivo = GetNext_Identity()
+                    regPlan_Articulo.Consecutivo = GetNext_Consecutivo_Articulo()
                     pSql.Table = "Monedero_Plan_Articulos"
                     pSql.Into("Consecutivo", New TValue(regPlan_Articulo.Consecutivo))
                     pSql.Into("Emp_Id", New TValue(regPlan_Articulo.Emp_Id))
@@ -184,6 +185,21 @@ Namespace WELVAVEX.PlanLealtad
                 _MsgError = pex.Message
                 Return False
             End Try
+        End Function
+        Private Function GetNext_Consecutivo_Articulo() As Long
+            Dim pSql As New TQuery(Me._Transaccion.Conexion)
+
+            pSql.Selected(New TMax(New TField("A", "Consecutivo"), "Maximo"))
+            pSql.From(New TFrom("Monedero_Plan_Articulos", "A", True))
+            If (pSql.Open) Then
+                If IsDBNull(pSql.Data.Rows(0).Item("Maximo")) Then
+                    Return 1
+                Else
+                    Return (pSql.Data.Rows(0).Item("Maximo") + 1)
+                End If
+            Else
+                Throw New Exception(pSql.MSG_Error)
+            End If
         End Function
         Protected Overrides Function GetNext_Identity() As Long
             Dim pSql As New TQuery(Me._Transaccion.Conexion)
