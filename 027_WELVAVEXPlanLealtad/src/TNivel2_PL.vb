@@ -336,7 +336,7 @@ Namespace WELVAVEX.PlanLealtad
                     For Each MRow As DataRow In MQuery.Data.Rows
                         Dim row_new As New TRegNivel2_PL
                         row_new.Nivel2_id = MRow("Id")
-                        row_new.Nombre = MRow("Nombre")
+                        row_new.Nombre = IIf(Not IsDBNull(MRow("Nombre")), MRow("Nombre"), "")
                         row_new.Nivel1_id = MRow("Nivel1")
                         MReturn.Add(row_new)
                     Next
