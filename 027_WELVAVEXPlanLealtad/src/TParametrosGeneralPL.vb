@@ -320,6 +320,7 @@ Namespace WELVAVEX.PlanLealtad
                 Else
                     Save_Msg(Me, Lis.MSG_Error, "Lista")
                     _MsgError = Lis.MSG_Error
+                    _Transaccion.RollBack()
                     Return "Error al consultar la tabla Parametro_Generales"
                 End If
 
@@ -348,6 +349,7 @@ Namespace WELVAVEX.PlanLealtad
                     Else
                         Save_Msg(Me, ListaConsulta.MSG_Error, "Lista")
                         _MsgError = ListaConsulta.MSG_Error
+                        _Transaccion.RollBack()
                         Return "Error al consultar la tabla Parametro_Generales"
                     End If
                     ' Committed only after the new value has been read back.
@@ -355,6 +357,7 @@ Namespace WELVAVEX.PlanLealtad
                 Else
                     Save_Msg(Me, upd.MSG_Error, "Modify")
                     _MsgError = upd.MSG_Error
+                    _Transaccion.RollBack()
                     Return "Error al editar Tiempo_Aire_Documento"
                 End If
 
