@@ -69,9 +69,10 @@ Public Class TSocioFrecuenteFavoritos
             query.SetValue("Favorito_Dia", New TValue(_Cols.Favorito_Dia))
             query.SetValue("Favorito_Fec_Actualizacion", New TField("Getdate()"))
 
-            ' Rows are matched only by Emp_Id and Favorito_Referencia, so every row of that
-            ' company with that reference is rewritten, whatever its Socio_Id.
+            ' Rows are matched by Emp_Id, Socio_Id and Favorito_Referencia, so only this member's
+            ' row of that company with that reference is rewritten.
             query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            query.Where(New TField("Socio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Socio_Id))
             query.Where(New TField("Favorito_Referencia"), OperadoresFiltros.Igual, New TValue(_Cols.Favorito_Referencia))
 
             If query.Execute Then
@@ -93,9 +94,10 @@ Public Class TSocioFrecuenteFavoritos
         Try
             Dim query As New TDelete(_Transaccion.Conexion)
             query.Table = "Socio_Frecuente_Favorito"
-            ' Same filter as Modify: every row of the company with this reference is deleted, for
-            ' all members.
+            ' Same filter as Modify: only this member's row of the company with this reference is
+            ' deleted.
             query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            query.Where(New TField("Socio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Socio_Id))
             query.Where(New TField("Favorito_Referencia"), OperadoresFiltros.Igual, New TValue(_Cols.Favorito_Referencia))
 
             If query.Execute Then
@@ -229,7 +231,7 @@ Public Class TSocioFrecuenteFavoritos
             _Cols.Favorito_Referencia = CStr(.Item("Favorito_Referencia"))
             _Cols.Favorito_Mes = CInt(.Item("Favorito_Mes"))
             _Cols.Favorito_Dia = CInt(.Item("Favorito_Dia"))
-            _Cols.Favorito_Fec_Actualizacion = CDate(IIf(Not IsDBNull(.Item("Favorito_Fec_Actualizacion")), .Item("Favorito_Fec_Actualizacion"), ""))
+            If Not IsDBNull(.Item("Favorito_Fec_Actualizacion")) Then _Cols.Favorito_Fec_Actualizacion = CDate(.Item("Favorito_Fec_Actualizacion"))
 
         End With
     End Sub
