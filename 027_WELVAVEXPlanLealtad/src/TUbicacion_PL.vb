@@ -44,15 +44,6 @@ Namespace WELVAVEX.PlanLealtad
             Try
 
                 'Definicion de variables
-                If _Cols.Ubicacion_Principal = True Then
-                    ' The main flag is cleared before the row is written. The new row, saved with
-                    ' Ubicacion_Principal set, is then the only main address of this member in the
-                    ' company. If clearing fails, Insert returns False before writing anything.
-                    If Not Remover_Ubicacion_Principal() Then
-                        Return False
-                    End If
-
-                End If
                 ' Names are unique per member. The check matches only Ubicacion_Nombre and
                 ' Socio_Id, so another member can use the same name. On a match the method returns
                 ' False, puts the message in _MsgError and writes nothing.
@@ -71,6 +62,15 @@ Namespace WELVAVEX.PlanLealtad
                     End If
                 End With
 
+                If _Cols.Ubicacion_Principal = True Then
+                    ' The main flag is cleared before the row is written. The new row, saved with
+                    ' Ubicacion_Principal set, is then the only main address of this member in the
+                    ' company. If clearing fails, Insert returns False before writing anything.
+                    If Not Remover_Ubicacion_Principal() Then
+                        Return False
+                    End If
+
+                End If
 
                 'Grabando la ubicación
                 Dim vCmd As New TInsert(_Transaccion.Conexion)
@@ -126,15 +126,6 @@ Namespace WELVAVEX.PlanLealtad
 
 
                 'Definicion de variables
-                If _Cols.Ubicacion_Principal = True Then
-                    ' Modify uses the same order. Every address of the member in the company loses
-                    ' the main flag, this one included. The update below then writes this row's
-                    ' flag back as True.
-                    If Not Remover_Ubicacion_Principal() Then
-                        Return False
-                    End If
-                End If
-
                 Dim vQuery1 As New TQuery(_Transaccion.Conexion)
                 'Verificando los datos
                 With vQuery1
@@ -152,6 +143,15 @@ Namespace WELVAVEX.PlanLealtad
                         End If
                     End If
                 End With
+
+                If _Cols.Ubicacion_Principal = True Then
+                    ' Modify uses the same order. Every address of the member in the company loses
+                    ' the main flag, this one included. The update below then writes this row's
+                    ' flag back as True.
+                    If Not Remover_Ubicacion_Principal() Then
+                        Return False
+                    End If
+                End If
 
                 'Modificando la ubicación
                 Dim vCmd As New TUpdate(_Transaccion.Conexion)
@@ -393,24 +393,24 @@ Namespace WELVAVEX.PlanLealtad
                     For Each vRow As DataRow In vQuery.Data.Rows
                         Dim vReg As New TRegUbicacion_PL
                         vReg.Ubicacion_Direccion_Id = vRow.Item("Ubicacion_Direccion_Id")
-                        vReg.Socio_Id = vRow.Item("Socio_Id")
+                        vReg.Socio_Id = IIf(Not IsDBNull(vRow.Item("Socio_Id")), vRow.Item("Socio_Id"), 0)
                         vReg.Emp_id = vRow.Item("Emp_Id")
                         vReg.Ubicacion_Id = vRow.Item("Ubicacion_Id")
-                        vReg.Ubicacion_Nombre = vRow.Item("Ubicacion_Nombre")
-                        vReg.Ubicacion_Compania = vRow.Item("Ubicacion_Compania")
-                        vReg.Ubicacion_Localidad = vRow.Item("Ubicacion_Localidad")
-                        vReg.Ubicacion_Num_Localidad = vRow.Item("Ubicacion_Num_Localidad")
+                        vReg.Ubicacion_Nombre = IIf(Not IsDBNull(vRow.Item("Ubicacion_Nombre")), vRow.Item("Ubicacion_Nombre"), "")
+                        vReg.Ubicacion_Compania = IIf(Not IsDBNull(vRow.Item("Ubicacion_Compania")), vRow.Item("Ubicacion_Compania"), "")
+                        vReg.Ubicacion_Localidad = IIf(Not IsDBNull(vRow.Item("Ubicacion_Localidad")), vRow.Item("Ubicacion_Localidad"), "")
+                        vReg.Ubicacion_Num_Localidad = IIf(Not IsDBNull(vRow.Item("Ubicacion_Num_Localidad")), vRow.Item("Ubicacion_Num_Localidad"), "")
                         vReg.Nivel1_Id = vRow.Item("Nivel1_Id")
                         vReg.Nivel2_Id = vRow.Item("Nivel2_Id")
                         vReg.Nivel3_Id = vRow.Item("Nivel3_Id")
                         vReg.Nivel4_Id = vRow.Item("Nivel4_Id")
                         vReg.Ubicacion_Barrio = vRow.Item("Ubicacion_Barrio")
-                        vReg.Ubicacion_Lado = vRow.Item("Ubicacion_Lado")
-                        vReg.Ubicacion_Senas = vRow.Item("Ubicacion_Senas")
-                        vReg.Ubicacion_Observaciones = vRow.Item("Ubicacion_Observaciones")
-                        vReg.Ubicacion_Codigo_Postal = vRow.Item("Ubicacion_Codigo_Postal")
-                        vReg.Ubicacion_Principal = vRow.Item("Ubicacion_Principal")
-                        vReg.Ubicacion_Telefono = vRow.Item("Ubicacion_Telefono")
+                        vReg.Ubicacion_Lado = IIf(Not IsDBNull(vRow.Item("Ubicacion_Lado")), vRow.Item("Ubicacion_Lado"), "")
+                        vReg.Ubicacion_Senas = IIf(Not IsDBNull(vRow.Item("Ubicacion_Senas")), vRow.Item("Ubicacion_Senas"), "")
+                        vReg.Ubicacion_Observaciones = IIf(Not IsDBNull(vRow.Item("Ubicacion_Observaciones")), vRow.Item("Ubicacion_Observaciones"), "")
+                        vReg.Ubicacion_Codigo_Postal = IIf(Not IsDBNull(vRow.Item("Ubicacion_Codigo_Postal")), vRow.Item("Ubicacion_Codigo_Postal"), "")
+                        vReg.Ubicacion_Principal = IIf(Not IsDBNull(vRow.Item("Ubicacion_Principal")), vRow.Item("Ubicacion_Principal"), False)
+                        vReg.Ubicacion_Telefono = IIf(Not IsDBNull(vRow.Item("Ubicacion_Telefono")), vRow.Item("Ubicacion_Telefono"), "")
 
                         vLista.Add(vReg)
                     Next
@@ -477,21 +477,21 @@ Namespace WELVAVEX.PlanLealtad
                         vReg.Socio_Id = vRow.Item("Socio_Id")
                         vReg.Emp_id = vRow.Item("Emp_Id")
                         vReg.Ubicacion_Id = vRow.Item("Ubicacion_Id")
-                        vReg.Ubicacion_Nombre = vRow.Item("Ubicacion_Nombre")
-                        vReg.Ubicacion_Compania = vRow.Item("Ubicacion_Compania")
-                        vReg.Ubicacion_Localidad = vRow.Item("Ubicacion_Localidad")
-                        vReg.Ubicacion_Num_Localidad = vRow.Item("Ubicacion_Num_Localidad")
+                        vReg.Ubicacion_Nombre = IIf(Not IsDBNull(vRow.Item("Ubicacion_Nombre")), vRow.Item("Ubicacion_Nombre"), "")
+                        vReg.Ubicacion_Compania = IIf(Not IsDBNull(vRow.Item("Ubicacion_Compania")), vRow.Item("Ubicacion_Compania"), "")
+                        vReg.Ubicacion_Localidad = IIf(Not IsDBNull(vRow.Item("Ubicacion_Localidad")), vRow.Item("Ubicacion_Localidad"), "")
+                        vReg.Ubicacion_Num_Localidad = IIf(Not IsDBNull(vRow.Item("Ubicacion_Num_Localidad")), vRow.Item("Ubicacion_Num_Localidad"), "")
                         vReg.Nivel1_Id = vRow.Item("Nivel1_Id")
                         vReg.Nivel2_Id = vRow.Item("Nivel2_Id")
                         vReg.Nivel3_Id = vRow.Item("Nivel3_Id")
                         vReg.Nivel4_Id = vRow.Item("Nivel4_Id")
                         vReg.Ubicacion_Barrio = vRow.Item("Ubicacion_Barrio")
-                        vReg.Ubicacion_Lado = vRow.Item("Ubicacion_Lado")
-                        vReg.Ubicacion_Senas = vRow.Item("Ubicacion_Senas")
-                        vReg.Ubicacion_Observaciones = vRow.Item("Ubicacion_Observaciones")
-                        vReg.Ubicacion_Codigo_Postal = vRow.Item("Ubicacion_Codigo_Postal")
-                        vReg.Ubicacion_Principal = vRow.Item("Ubicacion_Principal")
-                        vReg.Ubicacion_Telefono = vRow.Item("Ubicacion_Telefono")
+                        vReg.Ubicacion_Lado = IIf(Not IsDBNull(vRow.Item("Ubicacion_Lado")), vRow.Item("Ubicacion_Lado"), "")
+                        vReg.Ubicacion_Senas = IIf(Not IsDBNull(vRow.Item("Ubicacion_Senas")), vRow.Item("Ubicacion_Senas"), "")
+                        vReg.Ubicacion_Observaciones = IIf(Not IsDBNull(vRow.Item("Ubicacion_Observaciones")), vRow.Item("Ubicacion_Observaciones"), "")
+                        vReg.Ubicacion_Codigo_Postal = IIf(Not IsDBNull(vRow.Item("Ubicacion_Codigo_Postal")), vRow.Item("Ubicacion_Codigo_Postal"), "")
+                        vReg.Ubicacion_Principal = IIf(Not IsDBNull(vRow.Item("Ubicacion_Principal")), vRow.Item("Ubicacion_Principal"), False)
+                        vReg.Ubicacion_Telefono = IIf(Not IsDBNull(vRow.Item("Ubicacion_Telefono")), vRow.Item("Ubicacion_Telefono"), "")
 
                         vLista.Add(vReg)
                     Next
