@@ -57,7 +57,17 @@ Public Class TPrecioArticuloExcedenCosto
         Try
             Sql = New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
             Sql.Table = "Precio_Articulo_Exceden_Costo"
-            Sql.SetValue("Emp_Id", New TValue(_Cols.Emp_Id))
+            Sql.SetValue("Art_Exc_Costo_Neto", New TValue(_Cols.Art_Exc_Costo_Neto))
+            Sql.SetValue("Art_Exc_Costo_Neto_Actual", New TValue(_Cols.Art_Exc_Costo_Neto_Actual))
+            Sql.SetValue("Art_Exc_Costo_Bruto", New TValue(_Cols.Art_Exc_Costo_Bruto))
+            Sql.SetValue("Art_Exc_Costo_Bruto_Actual", New TValue(_Cols.Art_Exc_Costo_Bruto_Actual))
+            Sql.SetValue("Art_Exc_Precio_Maximo", New TValue(_Cols.Art_Exc_Precio_Maximo))
+            Sql.SetValue("Art_Exc_Precio_Maximo_Actual", New TValue(_Cols.Art_Exc_Precio_Maximo_Actual))
+            Sql.SetValue("Art_Exc_Estado", New TValue(_Cols.Art_Exc_Estado))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("Articulo_Importacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Importacion_id))
+            Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_id))
+            Sql.Where(New TField("Prov_id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_id))
             If Sql.Execute = True Then Return True Else Save_Msg(Me, Sql.MSG_Error, "Update") : _MsgError = Sql.MSG_Error : Return False
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Update")
