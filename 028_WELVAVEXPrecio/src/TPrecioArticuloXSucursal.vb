@@ -443,10 +443,10 @@ Public Class TPrecioArticuloXSucursal
                 ' table named Tabla.
                 If Not IsNothing(oSp.Data) Then
 
-                    ' Callers find the result under this name. _Data is not cleared here, and a
-                    ' DataSet refuses a second table with the same name. A repeat call on the same
-                    ' instance therefore ends in the catch and returns Nothing.
+                    ' Callers find the result under this name. A DataSet refuses a second table
+                    ' with the same name, so a Tabla left from an earlier call is removed first.
                     oSp.Data.TableName = "Tabla"
+                    If _Data.Tables.Contains("Tabla") Then _Data.Tables.Remove("Tabla")
                     _Data.Tables.Add(oSp.Data)
                 End If
             Else
@@ -491,6 +491,7 @@ Public Class TPrecioArticuloXSucursal
                 If Not IsNothing(oSp.Data) Then
 
                     oSp.Data.TableName = "Tabla"
+                    If _Data.Tables.Contains("Tabla") Then _Data.Tables.Remove("Tabla")
                     _Data.Tables.Add(oSp.Data)
                 End If
             Else
