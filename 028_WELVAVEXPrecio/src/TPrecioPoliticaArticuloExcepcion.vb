@@ -63,6 +63,9 @@ Public Class TPrecioPoliticaArticuloExcepcion
             With New TUpdate(_Transaccion.Conexion)
                 .Table = "Precio_Politica_X_Articulo_Excepcion"
                 .SetValue("Articulo_Id", New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Politica_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Politica_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                 If .Execute Then
                     Return True
                 End If
