@@ -16,6 +16,8 @@ Public Class TPrecioPoliticaCasa
     End Sub
 
     Private _Cols As New TRegPrecioPoliticaCasa
+    ' House of the last loaded record, so Modify can find the row whose house is changed.
+    Private _Casa_Id_Cargada As Object
 
     Public Property Col() As TRegPrecioPoliticaCasa
         Get
@@ -60,11 +62,15 @@ Public Class TPrecioPoliticaCasa
 
             UpdateT.Table = "Precio_Politica_X_Casa"
             UpdateT.SetValue("Casa_Id", New TValue(_Cols.Casa_Id))
+            UpdateT.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_Id))
+            UpdateT.Where(New TField("Politica_Id"), Filtros.Igual, New TValue(_Cols.Politica_Id))
+            UpdateT.Where(New TField("Casa_Id"), Filtros.Igual, New TValue(_Casa_Id_Cargada))
             If UpdateT.Execute = False Then
                 Call Save_Msg(Me, UpdateT.MSG_Error, "Update")
                 _MsgError = UpdateT.MSG_Error
                 Return False
             Else
+                _Casa_Id_Cargada = _Cols.Casa_Id
                 Return True
             End If
 
@@ -185,6 +191,7 @@ Public Class TPrecioPoliticaCasa
             _Cols.Emp_Id = .Item("Emp_Id")
             _Cols.Politica_Id = .Item("Politica_Id")
             _Cols.Casa_Id = .Item("Casa_Id")
+            _Casa_Id_Cargada = .Item("Casa_Id")
         End With
     End Sub
 
