@@ -60,6 +60,9 @@ Public Class TPrecioPoliticaSucursal
 
             UpdateT.Table = "Precio_Politica_X_Sucursal"
             UpdateT.SetValue("Suc_Id", New TValue(_Cols.Suc_Id))
+            UpdateT.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_Id))
+            UpdateT.Where(New TField("Politica_Id"), Filtros.Igual, New TValue(_Cols.Politica_Id))
+            UpdateT.Where(New TField("Suc_Id"), Filtros.Igual, New TValue(_Cols.Suc_Id))
             If UpdateT.Execute = False Then
                 Call Save_Msg(Me, UpdateT.MSG_Error, "Update")
                 _MsgError = UpdateT.MSG_Error
