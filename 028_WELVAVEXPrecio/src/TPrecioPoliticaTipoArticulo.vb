@@ -81,6 +81,9 @@ Public Class TPrecioPoliticaTipoArticulo
 
             insQuery.Table = "Precio_Politica_X_Tipo_Articulo"
             insQuery.SetValue("Tipo_Articulo_Id", New TValue(_Cols.Tipo_Articulo_Id))
+            insQuery.Where(New TField("Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
+            insQuery.Where(New TField("Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Politica_Id))
+            insQuery.Where(New TField("Tipo_Articulo_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Tipo_Articulo_Id))
 
             If insQuery.Execute() Then
                 Return True
