@@ -81,6 +81,9 @@ Public Class TPrecioPoliticaZona
 
             insQuery.Table = "Precio_Politica_X_Zona"
             insQuery.SetValue("Zona_Id", New TValue(_Cols.Zona_Id))
+            insQuery.Where(New TField("Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
+            insQuery.Where(New TField("Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Politica_Id))
+            insQuery.Where(New TField("Zona_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Zona_Id))
 
             If insQuery.Execute() Then
                 Return True
