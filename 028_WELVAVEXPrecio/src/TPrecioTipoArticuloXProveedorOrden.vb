@@ -447,7 +447,12 @@ Public Class TPrecioTipoArticuloXProveedorOrden
             ' rows would share NewID and the lookup could not tell them apart. Example: moving
             ' rank 3 up makes NewID 2, so the supplier now at 2 is read, this row becomes 2, and
             ' the neighbour becomes 3.
+            Dim Actual As TRegPrecioTipoArticuloXProveedorOrden = _Cols
+            _Cols = New TRegPrecioTipoArticuloXProveedorOrden With {.Emp_Id = Actual.Emp_Id, .Tipo_Articulo_Id = Actual.Tipo_Articulo_Id}
+            _Eof = True
             Dim MC_Old As TRegPrecioTipoArticuloXProveedorOrden = ListKeyXOrden(NewID)
+            _Cols = Actual
+            If _Eof Then Throw New System.Exception(_MsgError)
 
             Dim SQL As New TUpdate(_Transaccion.Conexion)
 
@@ -484,8 +489,13 @@ Public Class TPrecioTipoArticuloXProveedorOrden
 
             Dim OldID As Integer = _Cols.Articulo_Proveedor_Orden
             Dim NewID As Integer = OldID + 1
+            Dim Actual As TRegPrecioTipoArticuloXProveedorOrden = _Cols
+            _Cols = New TRegPrecioTipoArticuloXProveedorOrden With {.Emp_Id = Actual.Emp_Id, .Tipo_Articulo_Id = Actual.Tipo_Articulo_Id}
+            _Eof = True
             Dim MC_OLD As TRegPrecioTipoArticuloXProveedorOrden = ListKeyXOrden(NewID)
             MC_OLD = ListKeyXOrden(NewID)
+            _Cols = Actual
+            If _Eof Then Throw New System.Exception(_MsgError)
 
             Dim SQL As New TUpdate(_Transaccion.Conexion)
 
