@@ -201,6 +201,7 @@ Public Class TTipoRedondeo
 
       If mStoreProcedure.Execute Then
         mStoreProcedure.Data.TableName = "Redondeo"
+        If Me._Data.Tables.Contains("Redondeo") Then Me._Data.Tables.Remove("Redondeo")
         Me._Data.Tables.Add(mStoreProcedure.Data)
         ' Only the "Resultado" column of the first row is read; the whole result also stays in
         ' _Data under the name "Redondeo".
