@@ -56,6 +56,8 @@ Public Class TPrecioArticuloImportacioncosto
             MySql.Table = "Precio_Articulo_Importacion_costo"
             
             MySql.SetValue("Emp_Id", New TValue(_Cols.Emp_Id))
+            MySql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MySql.Where(New TField("Articulo_Importacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Importacion_id))
 
             If MySql.Execute Then                
                 Return True
@@ -76,6 +78,7 @@ Public Class TPrecioArticuloImportacioncosto
             Dim MySql As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
 
             MySql.Table = "Precio_Articulo_Importacion_costo"
+            MySql.Where(New TField("Articulo_Importacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Importacion_id))
 
             MySql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))            
 
@@ -209,6 +212,7 @@ Public Class TPrecioArticuloImportacioncosto
 
             If MySql.Execute Then
                 MySql.Data.TableName = "Encabezado"
+                If _Data.Tables.Contains("Encabezado") Then _Data.Tables.Remove("Encabezado")
                 _Data.Tables.Add(MySql.Data)
                 Return ""
             Else
@@ -299,7 +303,7 @@ Public Class TPrecioArticuloImportacioncosto
     Protected Overrides Function GetNext_Identity() As Long
         Dim MySql As New TQuery(_Transaccion.Conexion)
 
-        MySql.Selected(New TMax(New TField("A", "Politica_Id"), "Maximo"))
+        MySql.Selected(New TMax(New TField("A", "Articulo_Importacion_id"), "Maximo"))
         MySql.From(New TFrom("Precio_Articulo_Importacion_costo", "A", True))
         MySql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))                
 
@@ -362,6 +366,8 @@ Public Class TPrecioArticuloXProveedor
 
             Dim MySql As New TUpdate(_Transaccion.Conexion)
             MySql.Table = "Precio_Articulo_X_Proveedor"
+            MySql.SetValue("PAxP_Orden", New TValue(_Cols.PAxP_Orden))
+            MySql.SetValue("Articulo_Proveedor_Fecha_Modificacion", New TValue(Now))
 
             MySql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             MySql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
