@@ -34,7 +34,7 @@ Public Class TRepFact_UtilidadXMejorArt
             .Selected(New TField("C", "Categoria_Id", "Categoria_Id"))
             .Selected(New TField("C", "Categoria_Nombre", "Categoria_Nombre"))
 
-            .Selected(New TField("E", "Estadistica_Cantidad_Lineas", "Estadistica_Cantidad_Lineas"))
+            .Selected(New TSum(New TField("E", "Estadistica_Cantidad_Lineas"), "Estadistica_Cantidad_Lineas"))
             .Selected(New TSum(Venta_Total, "Venta_Total"))
 
             .From(New TFrom("Sucursal", "S", True))
