@@ -116,8 +116,8 @@ Public Class TFiltros
             ' The literal is read as 4 January under a month/day/year date format. That day always
             ' lies in ISO week 1, so its week's Monday is the start of week 1. Week 3 starts 14
             ' days later, and its EndDate is 20 days after that Monday.
-            _Query.Selected(New TField("DATEADD(wk,DATEDIFF(wk,0,'01/04/" + pAnno.ToString + "'),0)+((" + pSemana.ToString + "-1)*7) as StartDate"))
-            _Query.Selected(New TField("DATEADD(wk,DATEDIFF(wk,0,'01/04/" + pAnno.ToString + "'),0)+((" + pSemana.ToString + ")*7)-1 as EndDate"))
+            _Query.Selected(New TField("DATEADD(wk,DATEDIFF(wk,0,DATEADD(day,-1,'01/04/" + pAnno.ToString + "')),0)+((" + pSemana.ToString + "-1)*7) as StartDate"))
+            _Query.Selected(New TField("DATEADD(wk,DATEDIFF(wk,0,DATEADD(day,-1,'01/04/" + pAnno.ToString + "')),0)+((" + pSemana.ToString + ")*7)-1 as EndDate"))
 
             If _Query.Open Then
 
