@@ -34,11 +34,11 @@ Public Class TRegFact_ComisionXVendedor
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
             ' Dates are compared as yyyyMMdd strings, which sort in the same order as the dates
             ' they encode.
-            .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MayorQue, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd")))
-            .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MayorOIgual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd")))
+            .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MayorOIgual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd")))
+            .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MenorOIgual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd")))
 
             .Where(New TField("B", "Vendedor_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Vendedores))
-            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.MenorQue, New TValue("''"))
+            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.MayorQue, New TValue("''"))
             ' Article and salesperson rows are matched on the company as well as their id.
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
