@@ -126,7 +126,7 @@ Public Class TRegFact_Convenio
             ' Style 112 renders the date as yyyymmdd text, so the time of day plays no part in the
             ' range test.
             .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -159,7 +159,7 @@ Public Class TRegFact_Convenio
             .Where(New TField("TDC", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
             .Where(New TField("TDC", "Convenio_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Convenios))
             .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
         End With
 
         ' The union takes tickets first, then invoices. Both queries must keep the same column
