@@ -202,15 +202,15 @@ Public Class TRegFact_Descuento_Financiero
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "SubCategoria4_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA4", "SubCategoria4_Id"))
 		End With
 
-		' Both monedero joins are inner joins. In the detailed report, a line is listed only if
-		' its MonederoTarj_Id matches a card row and that card matches a plan row.
-		Dim JT As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Monedero_Tarjetas", "MT", True)
+		' Both monedero joins are left joins. In the detailed report, a line without a matching
+		' card or plan row is still listed with an empty plan.
+		Dim JT As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "Monedero_Tarjetas", "MT", True)
 		With JT
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MT", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "MonederoTarj_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MT", "MonederoTarj_Id"))
 		End With
 
-		Dim JMM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Monedero_Plan", "MP", True)
+		Dim JMM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "Monedero_Plan", "MP", True)
 		With JMM
 			.Where(New WELVAVEX.AccesoDatos.TField("MT", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MP", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("MT", "Monedero_id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MP", "Monedero_Id"))
@@ -563,15 +563,18 @@ Public Class TRegFact_Descuento_Financiero
 				.From(JTC)
 				.From(JA2)
 				.From(JDep)
-				' The summary joins neither Casa nor the category, cashier or monedero tables. As
-				' a result, the Casas filter applies only to the detailed report, and summary rows
-				' are not limited by the monedero joins.
+				.From(JCasa)
+				' The summary joins Casa but neither the category, cashier nor monedero tables. As
+				' a result, summary rows are not limited by the monedero joins.
 				.From(JSUB)
 				If P.Param.Utiliza_Marcas_Comerciales Then
 					.From(JMarca_Comercial)
 				End If
 				.Where(New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.TiposDeCliente))
 				.Where(New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Departamentos))
+				If Not String.IsNullOrEmpty(_Param.Casas) Then
+					.Where(New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Casas))
+				End If
 				.Where(New WELVAVEX.AccesoDatos.TField("TMP", "TipoDoc_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto("1,3,4,5"))
 
 				' Every non-aggregated column in the select list must appear here. TipoDoc_Id is
