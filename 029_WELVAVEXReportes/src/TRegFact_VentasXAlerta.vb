@@ -429,7 +429,7 @@ Public Class TRegFact_VentasXAlerta
         Dim vCampoGanancia As New TExpOperation(vCampoVentaTotal, OperacionExp.Resta, vCampoCostoTotal, "Ganancia")
         ' Only the scaled expression below is selected. This one exists as its operand, which is
         ' why both share the alias PorcGanancia.
-        Dim vCampoPorcGanancia As New TExpOperation(vCampoGanancia, OperacionExp.Division, vCampoVentaTotal, "PorcGanancia")
+        Dim vCampoPorcGanancia As New TExpOperation(vCampoGanancia, OperacionExp.Division, New TField("", "NULLIF((FD.Detalle_Precio_Unitario - FD.Detalle_Descuento_Monto) * FD.Detalle_Cantidad, 0)"), "PorcGanancia")
         Dim vCampoPorcGananciaM As New TExpOperation(vCampoPorcGanancia, OperacionExp.Multiplicacion, New TValue(100), "PorcGanancia")
 
         With mQueryFact
@@ -501,11 +501,11 @@ Public Class TRegFact_VentasXAlerta
             .From(vJoinProductos)
             .From(vJoinSucursales)
 
-            ' Fecha_Fin plus one day with <= covers the whole last day, and also a document
+            ' Fecha_Fin plus one day with < covers the whole last day, but not a document
             ' stamped exactly at midnight of the next day. For example, an end of the 31st takes
-            ' documents up to the 1st at 00:00:00 inclusive.
+            ' documents up to the 1st at 00:00:00 exclusive.
             .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MenorIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With mQueryTick
@@ -572,7 +572,7 @@ Public Class TRegFact_VentasXAlerta
             .From(vJoinSucursales)
 
             .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MenorIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             .OrdenBy("H", "Zona_Id", TipoOrden.Desendente)
             .OrdenBy("H", "Suc_Id", TipoOrden.Desendente)
