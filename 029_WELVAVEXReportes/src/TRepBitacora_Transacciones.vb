@@ -133,7 +133,7 @@ Public Class TRepBitacora_Transacciones
             .Selected(New TField("C", "Caja_Nombre", "Caja"))
             .Selected(New TField("TE", "Resolucion_Id", "Resolución"))
             .Selected(New TField("TE", "Factura_Id", "Consecutivo"))
-            .Selected(New TField("", "isNull( TE.Serie_Id,'Sin definir')", "'NC Serie'"))
+            .Selected(New TField("", "isNull( TE.Serie_Id,'Sin definir')", "Serie"))
             .Selected(New TField("TE", "Factura_Numero", "Número"))
             .Selected(New TField("TE", "Factura_Fecha", "Fecha"))
             .Selected(New TField("SD", "SubDoc_Tipo_Nombre", "Tipo"))
