@@ -116,7 +116,7 @@ Public Class TRepCotizacionesPendientes
             ' Style 112 turns the timestamp into a yyyymmdd string, so the time of day plays
             ' no part in the range check.
             .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.GET, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.LET, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.LET, New TValue(_Param.Fecha_Fin))
 
             ' Every non-aggregated column in the select list must appear here, or SQL Server
             ' rejects the grouped query.
