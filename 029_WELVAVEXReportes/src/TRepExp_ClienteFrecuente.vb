@@ -20,7 +20,6 @@ Public Class TRepExp_ClienteFrecuente
             .Selected(New TField("C", "Cliente_Id"))
             .Selected(New TField("C", "Cliente_Nombre"))
             .Selected(New TField("X", "Cliente_Ultima_Orden"))
-            .Selected(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.Hora, "Hora"))
 
             .Selected(New TCount(New TField("*"), "Pedidos"))
             .Selected(New TSum(New TField("O", "Orden_Total"), "Total"))
