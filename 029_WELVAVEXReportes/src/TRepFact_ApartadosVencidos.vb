@@ -63,8 +63,8 @@ Public Class TRepFact_ApartadosVencidos
             .Where(New TField("C", "Emp_ID"), OperadoresFiltros._Igual_, New TField("A", "Emp_ID"))
             .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Igual_, New TField("A", "Cliente_Id"))
 
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Mayor_Igual_, New TField(_Param.Valor_Minimo))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Menor_Igual_, New TField(_Param.Valor_Maximo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Mayor_Igual_, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Menor_Igual_, New TValue(_Param.Valor_Maximo))
 
 
             .OrdenBy("A", "Apdo_Fecha")
