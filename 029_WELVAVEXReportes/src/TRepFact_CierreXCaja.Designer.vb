@@ -47,6 +47,12 @@ Public Class TRepFact_CierreXCaja
 
         Catch ex As Exception
 
+            MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Generar")
+
+            _Msg_error = ex.Message
+
+            Generar = False
+
         End Try
 
     End Function
