@@ -60,7 +60,9 @@ Public Class TRepFact_CierreXCajero
                 Return False
             End If
         Catch ex As Exception
-
+            Mensajes.Metodos.Save_Msg(Me, ex.Message, "Generar")
+            _Msg_error = ex.Message
+            Return False
         End Try
 
     End Function
