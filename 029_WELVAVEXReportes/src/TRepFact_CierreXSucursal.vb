@@ -53,6 +53,10 @@ Public Class TRepFact_CierreXSucursal
                 Return False
             End If
         Catch ex As Exception
+            Mensajes.Metodos.Save_Msg(Me, ex.Message, "Generar")
+            _SQL = _Store_Procedure.SQL
+            _Msg_error = ex.Message
+            Return False
 
         End Try
 
