@@ -59,14 +59,15 @@ Public Class TRepFact_CobrosAdministrativos
 
       
         With _Max
-            ' At most one run is reported: the lowest bitacora_id that passes these filters. If
-            ' none passes, the IN list is empty and the report returns no rows.
+            ' At most one run is reported: the chosen Bitacora, or with none chosen (0) the lowest
+            ' bitacora_id that passes these filters. If none passes, the IN list is empty and the
+            ' report returns no rows.
             .Selected(New TMin(New TField("bitacora_id"), "bitacora_id"))
             .From(New TFrom("Monedero_Tarjetas_Bitacora_Administrativo", True))
             .Where(New TField("", "emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("", "cobro_id"), OperadoresFiltros.Igual, New TValue(_Param.CobroAdministrativo))
             .WhereOR(New TField("", "bitacora_id"), OperadoresFiltros.Igual, New TValue(_Param.Bitacora))
-            .WhereOR(New TValue(_Param.Bitacora), OperadoresFiltros.Igual, New TValue(_Param.Bitacora))
+            .WhereOR(New TValue(_Param.Bitacora), OperadoresFiltros.Igual, New TValue(0))
 
             .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
