@@ -20,11 +20,9 @@ Public Class TRepFact_CostoDeVentas
         New TField("E", "Estadistica_Precio_Gravado")
         )
 
-        ' VentaBruta is price minus discount, e.g. 500 - 50 = 450.
-        Dim VentaBruta As New TExpOperation(
-            New TField("E", "Estadistica_Precio"),
-            OperacionExp.opResta,
-            New TField("E", "Estadistica_Descuento"))
+        ' VentaBruta is price minus discount, e.g. 500 - 50 = 450. NULLIF makes a zero NULL, so a
+        ' row with no net sale leaves its Factor empty instead of dividing by zero.
+        Dim VentaBruta As New TField("", "NULLIF(E.Estadistica_Precio - E.Estadistica_Descuento, 0)")
 
         Dim Division1 As New TExpOperation(
             VentaBruta,
@@ -32,28 +30,16 @@ Public Class TRepFact_CostoDeVentas
             New TValue(100)
             )
         Dim Division2 As New TExpOperation(
-            Division1,
-            OperacionExp.opMultiplicacion,
-            New TField("E", "Estadistica_Costo")
+            New TField("E", "Estadistica_Costo"),
+            OperacionExp.opDivision,
+            Division1
             )
-        ' Factor is (VentaBruta / 100) * Costo * 100: with VentaBruta 450 and Costo 200, 4.5 *
-        ' 200 * 100 = 90000, then summed per branch and department.
+        ' Factor is Costo / (VentaBruta / 100) / 100: with VentaBruta 450 and Costo 200, 200 /
+        ' 4.5 / 100 = 0.444, then summed per branch and department.
         Dim Factor As New TExpOperation(
-            Division2, OperacionExp.opMultiplicacion, New TValue(100), "Factor"
+            Division2, OperacionExp.opDivision, New TValue(100), "Factor"
             )
 
-        Dim Gasto As New TExpOperation(
-            VentaBruta,
-            OperacionExp.opSuma,
-            New TField("E", "Estadistica_Gasto")
-            )
-        ' This adds tax on top of VentaBruta plus expense: with Gasto 20 and Impuesto 60, 450
-        ' + 20 + 60 = 530, which is summed as Venta_Neta.
-        Dim Impuesto As New TExpOperation(
-            Gasto,
-            OperacionExp.opSuma,
-            New TField("E", "Estadistica_Impuesto")
-            )
         With _Query
             .Selected(New TField("E", "Suc_Id", "Sucursal_Id"))
             .Selected(New TField("E", "Depto_Id", "Depto_Id"))
@@ -62,7 +48,7 @@ Public Class TRepFact_CostoDeVentas
             .Selected(New TSum(New TField("E", "Estadistica_Precio"), "Venta_Bruta"))
             .Selected(New TSum(New TField("E", "Estadistica_Descuento"), "Descuentos"))
             .Selected(New TSum(New TField("E", "Estadistica_Impuesto"), "Impuestos"))
-            .Selected(New TSum(Impuesto, "Venta_Neta"))
+            .Selected(New TSum(VentaNeta, "Venta_Neta"))
             .Selected(New TSum(New TField("E", "Estadistica_Costo"), "Costo"))
             .Selected(New TSum(Factor, "Factor"))
             .Selected(New TSum(New TField("E", "Estadistica_Gasto", ""), "Gasto"))
