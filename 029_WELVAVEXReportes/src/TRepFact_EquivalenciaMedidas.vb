@@ -41,12 +41,12 @@ Public Class TRepFact_EquivalenciaMedidas
             Case 4
                 ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Cubicaje_Producto"), OperacionExp.Multiplicacion, New TValue(_Param.Factor))
             Case Else
-                ExpresionSustitucion = New TExpOperation(New TValue(1), OperacionExp.Suma, New TValue(1))
+                ExpresionSustitucion = New TExpOperation(New TValue(1), OperacionExp.Multiplicacion, New TValue(1))
         End Select
 
         ' Built once and selected by both queries, so invoices and tickets compute
         ' Equivalencia identically.
-        Dim ExpEquivalencia As TSum = New TSum(New TExpOperation(ExpresionSustitucion, OperacionExp.Suma,
+        Dim ExpEquivalencia As TSum = New TSum(New TExpOperation(ExpresionSustitucion, OperacionExp.Multiplicacion,
                                                               New TField("FD", "Detalle_Cantidad")),
                                                               "Equivalencia")
 
