@@ -45,23 +45,23 @@ Public Class TRepFact_PromocionCupones
             .Where(New TField("FDPPC", "Usuario_Id_Creacion"), OperadoresFiltros.Igual, New TField("SU", "Usuario_Id"))
         End With
 
-        ' The redemption joins are inner joins, so only coupons whose Suc_Id_Redencion and
-        ' Usuario_Id_Actualizacion match existing rows reach the report. The emission joins above
-        ' are left joins and keep every coupon.
-        Dim RelSucursal_Aux As TJoin = New TJoin(TTipoJoin.InnerJoin, "Sucursal", "SAux", True)
+        ' The redemption joins are left joins like the emission joins above, so every coupon
+        ' reaches the report, and one not yet redeemed has empty redemption branch, zone, city
+        ' and user.
+        Dim RelSucursal_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Sucursal", "SAux", True)
         With RelSucursal_Aux
             .Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.Igual, New TField("SAux", "Emp_Id"))
             .Where(New TField("FDPPC", "Suc_Id_Redencion"), OperadoresFiltros.Igual, New TField("SAux", "Suc_Id"))
         End With
 
-        Dim RelZona_Aux As TJoin = New TJoin(TTipoJoin.InnerJoin, "Zona", "ZAux", True)
+        Dim RelZona_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Zona", "ZAux", True)
         With RelZona_Aux
             .Where(New TField("SAux", "Emp_Id"), OperadoresFiltros.Igual, New TField("ZAux", "Emp_Id"))
             .Where(New TField("SAux", "Zona_Id"), OperadoresFiltros.Igual, New TField("ZAux", "Zona_Id"))
         End With
 
 
-        Dim RelNivel3_Aux As TJoin = New TJoin(TTipoJoin.InnerJoin, "Nivel3", "N3Aux", True)
+        Dim RelNivel3_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Nivel3", "N3Aux", True)
         With RelNivel3_Aux
             .Where(New TField("SAux", "Emp_Id"), OperadoresFiltros.Igual, New TField("N3Aux", "Emp_Id"))
             .Where(New TField("SAux", "Nivel1_id"), OperadoresFiltros.Igual, New TField("N3Aux", "Nivel1_id"))
@@ -69,7 +69,7 @@ Public Class TRepFact_PromocionCupones
             .Where(New TField("SAux", "Nivel3_id"), OperadoresFiltros.Igual, New TField("N3Aux", "Nivel3_id"))
         End With
 
-        Dim RelSeg_Usuario_Aux As TJoin = New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario", "SUAux", True)
+        Dim RelSeg_Usuario_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "SUAux", True)
         With RelSeg_Usuario_Aux
             .Where(New TField("FDPPC", "Usuario_Id_Actualizacion"), OperadoresFiltros.Igual, New TField("SUAux", "Usuario_Id"))
         End With
