@@ -41,7 +41,7 @@ Public Class TRepFact_SaldosMonedero
             .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, so movements timed at any hour of the
             ' end date are included. Every range filter in this method uses these same bounds.
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With
@@ -52,7 +52,7 @@ Public Class TRepFact_SaldosMonedero
             .Selected(New TMin(New TField("consecutivo"), "consecutivo"))
             .From(New TFrom("Monedero_Tarjetas_Mov_Histo", True))
             .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With
@@ -85,8 +85,9 @@ Public Class TRepFact_SaldosMonedero
             .Selected(New TField("sum(case when mov_origen='ADM'  then mov_cancela else 0 end) Administrativo"))
             .Selected(New TValue(0, "mov_final"))
             .From(New TFrom("Monedero_Tarjetas_Mov_Histo", True))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With
