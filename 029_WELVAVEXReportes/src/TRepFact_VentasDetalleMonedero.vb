@@ -200,9 +200,9 @@ Public Class TRepFact_VentasDetalleMonedero
             .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue("0"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
             ' Style 112 turns the date into yyyymmdd text, so the time of day plays no part in
-            ' the range test. The upper bound is built from the day after Fecha_Fin.
+            ' the range test. The upper bound is Fecha_Fin itself.
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
         End With
 
         With _Query2
@@ -227,7 +227,7 @@ Public Class TRepFact_VentasDetalleMonedero
             .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue("0"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
         End With
 
         ' Invoices and tickets are combined into one row source. The final order comes only
@@ -274,9 +274,8 @@ Public Class TRepFact_VentasDetalleMonedero
             ' 1.337 = 4.011, which becomes 4.01.
             .Selected(New TRound(OperacionCostoVenta, 2, "'Costo Venta'", 0))
             .Selected(New TField("G", "Casa_Nombre", "Casa"))
-            ' In the format, hh is a 12-hour clock with no AM/PM marker, so 14:05 and 02:05
-            ' print the same.
-            .Selected(New TField("FORMAT(tmp.Factura_Fecha,'dd/MM/yyyy hh:mm:ss') as 'Fecha de Movimiento'"))
+            ' In the format, HH is a 24-hour clock, so 14:05 and 02:05 print differently.
+            .Selected(New TField("FORMAT(tmp.Factura_Fecha,'dd/MM/yyyy HH:mm:ss') as 'Fecha de Movimiento'"))
             .Selected(CaseCanal)
             .From(New TFrom(_Union, "TMP"))
             .From(_Join3)
