@@ -101,9 +101,9 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         QFactura.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
         QFactura.Where(New TField("D", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
         QFactura.Where(New TField("D", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
-        ' Detail rows are matched by article, not by Detalle_Id. Each coupon line therefore pairs
-        ' with every detail line of that article in the same document.
-        QFactura.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Mayor, New TValue(0))
+        ' A coupon's Detalle_Id numbers the coupons, not the detail lines, so each coupon line
+        ' pairs with the first detail line of its article in the same document.
+        QFactura.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Igual, Nothing, PrimeraLinea("Factura_Detalle"))
         QFactura.Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
 
         QFactura.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
@@ -170,7 +170,7 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         QTicket.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
         QTicket.Where(New TField("D", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
         QTicket.Where(New TField("D", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
-        QTicket.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Mayor, New TValue(0))
+        QTicket.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Igual, Nothing, PrimeraLinea("Ticket_Detalle"))
         QTicket.Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
 
         QTicket.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
@@ -184,6 +184,19 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         _Union.AddSql(QFactura)
         _Union.AddSql(QTicket)
     End Sub
+
+    ''' <summary>
+    ''' The lowest Detalle_Id of pTabla with the coupon line's (A) document and article.
+    ''' </summary>
+    Private Function PrimeraLinea(ByVal pTabla As String) As TQuery
+        Dim QLinea As TQuery = New TQuery(_Transaccion.Conexion)
+        QLinea.Selected(New TMin(New TField("DL", "Detalle_Id"), "Detalle_Id"))
+        QLinea.From(New TFrom(pTabla, "DL", True))
+        For Each Campo As String In {"Emp_Id", "TipoDoc_id", "Suc_Id", "Caja_Id", "Factura_Id", "Articulo_Id"}
+            QLinea.Where(New TField("DL", Campo), OperadoresFiltros._Igual, New TField("A", Campo))
+        Next
+        Return QLinea
+    End Function
 
     Protected Overrides Sub LlenarDataSet(ByVal Dt As DataTable)
         ' If no result table comes back, no "Ventas" table is added.
