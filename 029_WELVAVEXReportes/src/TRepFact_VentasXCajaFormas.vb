@@ -176,7 +176,7 @@ Public Class TRepFact_VentasXCajaFormas
                 rowNew.Item("Caja_Id") = Row.Item("Caja_Id")
                 rowNew.Item("Caja_Nombre") = Row.Item("Caja_Nombre")
 
-                rowNew.Item("FormaPago") = "Descuentos"
+                rowNew.Item("FormaPago") = "Redondeos"
                 rowNew.Item("Monto") = Row.Item("Redondeos")
                 dtnew.Rows.Add(rowNew)
             End If
