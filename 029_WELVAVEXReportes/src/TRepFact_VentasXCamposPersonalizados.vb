@@ -61,6 +61,7 @@ Public Class TRepFact_VentasXCamposPersonalizados
 
             'Where
             .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_ID")) 'JOINS
@@ -82,15 +83,15 @@ Public Class TRepFact_VentasXCamposPersonalizados
                     Cadena_Campo = Campo
                     Select Case Cadena_Campo.Split("|").GetValue(0)
                         Case _Custom1
-                            .WhereOR(New TField("A", "Articulo_Custom1"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(0)))
+                            .WhereOR(New TField("A", "Articulo_Custom1"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(1)))
                         Case _Custom2
-                            .WhereOR(New TField("A", "Articulo_Custom2"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(0)))
+                            .WhereOR(New TField("A", "Articulo_Custom2"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(1)))
                         Case _Custom3
-                            .WhereOR(New TField("A", "Articulo_Custom3"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(0)))
+                            .WhereOR(New TField("A", "Articulo_Custom3"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(1)))
                         Case _Custom4
-                            .WhereOR(New TField("A", "Articulo_Custom4"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(0)))
+                            .WhereOR(New TField("A", "Articulo_Custom4"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(1)))
                         Case _Custom5
-                            .WhereOR(New TField("A", "Articulo_Custom5"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(0)))
+                            .WhereOR(New TField("A", "Articulo_Custom5"), OperadoresFiltros.Igual, New TValue(Cadena_Campo.Split("|").GetValue(1)))
                     End Select
                 Next
             End If
