@@ -56,7 +56,7 @@ Public Class TRepFact_VentasXCategoria
             .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E", "Categoria_Id"))
 
 
-            .OrdenBy("E", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("C", "Categoria_Nombre", TipoOrden.Ascendente)
         End With
 
