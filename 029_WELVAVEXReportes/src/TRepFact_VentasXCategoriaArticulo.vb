@@ -158,10 +158,10 @@ Public Class TRepFact_VentasXCategoriaArticulo
 
         Dim Codigo_Articulo As New TCase(
             New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")),
-            New TField("F", "Articulo_Codigo_Principal"), "Articulo_Codigo_Principal")
+            New TField("F", "Articulo_Id"), "Articulo_Codigo_Principal")
         Codigo_Articulo.AddWhen(
             New TField("F", "Articulo_Codigo_Principal"),
-            New TField("F", "Articulo_Id"))
+            New TField("F", "Articulo_Codigo_Principal"))
 
         ' Quantity times unit price. Descuento, Impuesto and Costo below also multiply a
         ' per-unit amount by quantity.
@@ -247,8 +247,8 @@ Public Class TRepFact_VentasXCategoriaArticulo
         Case_.AddWhen(New TValue("PU"), New TValue("Tienda"))
 
         With _Query
-            ' This format-103 expression must stay textually identical to the GroupBy and
-            ' OrdenBy entries, or SQL Server rejects the select list.
+            ' This format-103 expression must stay textually identical to the GroupBy
+            ' entry, or SQL Server rejects the select list.
             .Selected(New TField("Convert(varchar(10), A.Factura_Fecha, 103) as 'Fecha'")) 'Fecha
 
             .Selected(Case_)
@@ -360,7 +360,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .GroupBy("Q", "Tipo_Articulo_Nombre")
 
             ' Rows are ordered by date, zone, branch, category chain, then article.
-            .OrdenBy("", "Convert(varchar(10), A.Factura_Fecha, 103)", TipoOrden.Ascendente)
+            .OrdenBy("", "Min(A.Factura_Fecha)", TipoOrden.Ascendente)
             .OrdenBy("D", "Zona_Id", TipoOrden.Ascendente)
             .OrdenBy("A", "Suc_Id", TipoOrden.Ascendente)
             .OrdenBy("F", "Categoria_Id", TipoOrden.Ascendente)
