@@ -31,7 +31,7 @@ Public Class TRepFact_VentasXCategoriaDomicilio
         End With
         ' Factura_Devolucion is matched on Devolucion_Id, which links the header as a return to
         ' its original invoice columns in C.
-        Dim JDevolucion As New TJoin(TTipoJoin.InnerJoin, "Factura_Devolucion", "C", True)
+        Dim JDevolucion As New TJoin(TTipoJoin.LeftOuterJoin, "Factura_Devolucion", "C", True)
         With JDevolucion
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("C", "Emp_Id"))
             .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igualacion, New TField("C", "TipoDoc_Id"))
