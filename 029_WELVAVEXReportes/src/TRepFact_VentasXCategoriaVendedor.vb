@@ -61,7 +61,7 @@ Public Class TRepFact_VentasXCategoriaVendedor
             ' Style 112 renders the date as yyyymmdd without the time, so the comparison works by
             ' calendar day.
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
         End With
 
 
@@ -90,14 +90,14 @@ Public Class TRepFact_VentasXCategoriaVendedor
         Articulo.Where(New TField("A", "articulo_id"), OperadoresFiltros.Equal, New TField("F", "articulo_id"))
 
         'Join con Articulo_X_Proveedor
-        Dim ArticuloXProveedor As New TJoin(TTipoJoin.Inner_Join, "articulo_X_proveedor", "G", True)
+        Dim ArticuloXProveedor As New TJoin(TTipoJoin.Left_Join, "articulo_X_proveedor", "G", True)
 
         ArticuloXProveedor.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("G", "Emp_Id"))
         ArticuloXProveedor.Where(New TField("F", "articulo_id"), OperadoresFiltros.Equal, New TField("G", "articulo_id"))
         ArticuloXProveedor.Where(New TField("G", "prov_principal"), OperadoresFiltros.Equal, New TValue(1))
 
         'Join con Proveedor
-        Dim Proveedor As New TJoin(TTipoJoin.Inner_Join, "Proveedor", "H", True)
+        Dim Proveedor As New TJoin(TTipoJoin.Left_Join, "Proveedor", "H", True)
         Proveedor.Where(New TField("G", "Emp_Id"), OperadoresFiltros.Equal, New TField("H", "Emp_Id"))
         Proveedor.Where(New TField("G", "Prov_Id"), OperadoresFiltros.Equal, New TField("H", "Prov_Id"))
 
@@ -167,8 +167,8 @@ Public Class TRepFact_VentasXCategoriaVendedor
         Dim CasoProveedor As New TCase(New TIsNull(New TField("H", "Prov_Nombre"), New TValue("")), New TField("H", "Prov_Nombre"), "Proveedor")
 
         'Caso Codigo Principal
-        Dim CasoCodPrincipal As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Codigo_Principal"), "'ID Artículo'")
-        CasoCodPrincipal.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id"))
+        Dim CasoCodPrincipal As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Id"), "'ID Artículo'")
+        CasoCodPrincipal.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Codigo_Principal"))
 
         'Campos Calculados
         Dim VentaTotal As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TExpOperation(New TField("A.Detalle_Precio_Unitario"), OperacionExp.Resta, New TField("A.Detalle_Descuento_Monto")), "'Venta Total'")
@@ -265,7 +265,7 @@ Public Class TRepFact_VentasXCategoriaVendedor
             .Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.In, New TConjunto(_Param.TipoArticulos))
             ' The outer query repeats the company and date bounds from the subquery.
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
 
             ' The article filter is optional: an empty or Nothing list leaves every article in.
             ' The other lists are always applied.
