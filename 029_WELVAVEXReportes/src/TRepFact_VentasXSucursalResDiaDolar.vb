@@ -104,8 +104,8 @@ Public Class TRepFact_VentasXSucursalResDiaDolar
             .Selected(New TSum(E12, "Venta_Neta"))
             .Selected(New TSum(C4, "Estadistica_Impuesto"))
             .Selected(New TSum(E15, "Venta_Total"))
-            .Selected(New TSum(E5, "Estadistica_Gasto"))
-            .Selected(New TSum(E6, "Estadistica_Servicio"))
+            .Selected(New TSum(C5, "Estadistica_Gasto"))
+            .Selected(New TSum(C6, "Estadistica_Servicio"))
 
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E", True))
