@@ -64,7 +64,7 @@ Public Class TRepFact_VentasXVendedor
                 .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
                 ' The end date is moved one day forward so that rows stamped during the last
                 ' selected day still pass the upper bound.
-                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             End With
             Return Result
         Catch ex As Exception
