@@ -84,7 +84,7 @@ Public Class TRepFact_VentasXVendedorClienteFact
 
             .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.Like, New TConjunto(_Param.Vendedores))
 
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Mayor, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, so an invoice timed late on the last
             ' day, such as 23:59, still falls inside the range.
             .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
