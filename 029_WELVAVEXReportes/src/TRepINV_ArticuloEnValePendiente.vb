@@ -32,7 +32,7 @@ Public Class TRepINV_ArticuloEnValePendiente
       .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("C", "Articulo_Id"))
       .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
       .Where(New TField("A", "Suc_id"), OperadoresFiltros.igual, New TField("B", "Suc_id"))
-      .Where(New TField("A", "Detalle_Cantidad"), OperadoresFiltros.Menor, New TField("A", "Detalle_Entregado"))
+      .Where(New TField("A", "Detalle_Entregado"), OperadoresFiltros.Menor, New TField("A", "Detalle_Cantidad"))
 
       ' Only the requested company and the listed branches are included.
       .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
