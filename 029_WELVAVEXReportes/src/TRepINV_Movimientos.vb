@@ -58,7 +58,7 @@ Public Class TRepInv_Movimientos
             .Where(New TField("AP", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
             .Where(New TField("AP", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
             .Where(New TField("AP", "Bodega_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Bodegas))
-            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd") & " 00:00:00.000"))
+            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
             .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
         End With
 
@@ -80,7 +80,7 @@ Public Class TRepInv_Movimientos
             .Where(New TField("M", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
             .Where(New TField("M", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
             .Where(New TField("M", "Bodega_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Bodegas))
-            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd") & " 00:00:00.000"))
+            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
             .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
 
             ' Movement types are matched by company and type id together.
