@@ -49,7 +49,7 @@ Public Class TRepINV_ValePendienteXCliente
             .Where(New TField("D", "Cliente_Id"), OperadoresFiltros.oIgual, New TField("E", "Cliente_Id"))
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.oIgual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.oIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("D", "Factura_Fecha"), OperadoresFiltros.oMayor, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("D", "Factura_Fecha"), OperadoresFiltros.oMayorIgual, New TValue(_Param.Fecha_Inicio))
             ' The end bound is the day after Fecha_Fin with a strict less-than, so the whole last
             ' day is included. For example, Fecha_Fin of 31 March keeps dates before 1 April
             ' 00:00.
@@ -88,7 +88,7 @@ Public Class TRepINV_ValePendienteXCliente
             .Where(New TField("D", "Cliente_Id"), OperadoresFiltros.oIgual, New TField("E", "Cliente_Id"))
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.oIgual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.oIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("D", "Factura_Fecha"), OperadoresFiltros.oMayor, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("D", "Factura_Fecha"), OperadoresFiltros.oMayorIgual, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("D", "Factura_Fecha"), OperadoresFiltros.oMenor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .OrdenBy("A", "Emp_Id")
             .OrdenBy("B", "Suc_Id")
