@@ -22,13 +22,14 @@ Public Class TRepInv_ArticulosConComprometido
 
         Dim Q_Inv_Despacho_Encabezado As TJoin
 
-        ' No column of B is selected. This join only decides which orders appear, and each
-        ' matching dispatch header repeats the order's detail rows.
+        ' No column of B is selected. This join only decides which orders appear, and only
+        ' the first dispatch header of each order is matched.
         Q_Inv_Despacho_Encabezado = New TJoin(TTipoJoin.Join_Default, "Inv_Despacho_Encabezado", "B", True)
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TField("B", "Cedi_Id"))
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
+        Q_Inv_Despacho_Encabezado.Where(New TField("B", "SubPedido_Id"), OperadoresFiltros.Igual, New TField("", "(select min(D.SubPedido_Id) from Inv_Despacho_Encabezado D where D.Emp_Id = B.Emp_Id and D.Cedi_Id = B.Cedi_Id and D.Suc_Id = B.Suc_Id and D.Pedido_Id = B.Pedido_Id)"))
 
         Dim Q_Pedido_Detalle As TJoin
         Q_Pedido_Detalle = New TJoin(TTipoJoin.Join_Left, "Pedido_Detalle", "C", True)
@@ -219,7 +220,7 @@ Public Class TRepInv_ArticulosConComprometido
         Q_Sucursal.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
         Q_Sucursal.Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-        Dim Q_Sucursal2 As New TJoin(TTipoJoin.Join_Default, "Sucursal", "S2", True)
+        Dim Q_Sucursal2 As New TJoin(TTipoJoin.Join_Left, "Sucursal", "S2", True)
         Q_Sucursal2.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S2", "Emp_Id"))
         Q_Sucursal2.Where(New TField("TMP", "Suc_Origen"), OperadoresFiltros.Igual, New TField("S2", "Suc_Id"))
 
