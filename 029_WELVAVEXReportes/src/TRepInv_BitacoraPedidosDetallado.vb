@@ -91,7 +91,7 @@ Public Class TRepInv_BitacoraPedidosDetallado
             .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
             ' The end day plus one day is used as the bound. With end day D the bound is D+1 at
             ' 00:00, so orders created at any time on D are kept.
-            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .Where(New TField("T", "Categoria_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Categorias))
             .Where(New TField("C", "Casa_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Casas))
 
