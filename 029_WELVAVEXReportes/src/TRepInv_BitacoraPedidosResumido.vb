@@ -63,7 +63,7 @@ Public Class TRepInv_BitacoraPedidosResumido
             .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
             ' The end day plus one day is used as the bound, so the whole end day is included, as
             ' in the detailed report.
-            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .Where(New TField("T", "Categoria_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Categorias))
             .Where(New TField("C", "Casa_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Casas))
             ' Every selected column that is not a TSum must also appear in GroupBy. A field added
