@@ -372,8 +372,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .From(New TFrom("Proveedor", "C", True))
                 .From(New TFrom("Sucursal", "S", True))
 
-                ' Header and detail are matched on company, branch and slip id only; warehouse is
-                ' not part of this match in the summary.
+                ' Header and detail are matched on company, branch, warehouse and slip id.
                 .Where(New TField("BE", "Emp_Id"),
                        OperadoresFiltros.Igual,
                        New TField("A", "Emp_Id"))
@@ -381,6 +380,10 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Where(New TField("BE", "Suc_Id"),
                        OperadoresFiltros.Igual,
                        New TField("A", "Suc_Id"))
+
+                .Where(New TField("BE", "Bodega_Id"),
+                       OperadoresFiltros.Igual,
+                       New TField("A", "Bodega_Id"))
 
                 .Where(New TField("BE", "Boleta_Id"),
                        OperadoresFiltros.Igual,
@@ -454,6 +457,10 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Where(New TField("BE", "Suc_Id"),
                        OperadoresFiltros.Igual,
                        New TField("A", "Suc_Id"))
+
+                .Where(New TField("BE", "Bodega_Id"),
+                       OperadoresFiltros.Igual,
+                       New TField("A", "Bodega_Id"))
 
                 .Where(New TField("BE", "Boleta_Id"),
                        OperadoresFiltros.Igual,
