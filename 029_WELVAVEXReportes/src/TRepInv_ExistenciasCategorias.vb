@@ -47,7 +47,7 @@ Public Class TRepInv_ExistenciasCategorias
 
       ' The company flag chooses between the branch's own price type and price 1 for every
       ' article.
-      If Aux_reg.Tipo_Precio_Sucursal Then
+      If Aux_reg IsNot Nothing AndAlso Aux_reg.Tipo_Precio_Sucursal AndAlso Aux_regSuc IsNot Nothing Then
         ' The column name is built from the price type. For example, type 3 reads AxS_Precio3. The
         ' type comes from _Param.Sucursal only, so every branch in _Param.Sucursales is priced
         ' with that same column.
