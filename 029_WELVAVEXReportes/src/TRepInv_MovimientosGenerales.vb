@@ -20,6 +20,7 @@ Public Class TRepInv_MovimientosGenerales
         Dim _Case As New TCase(New TField("E", "Mov_Estado"), New TValue("GUARDADO"), "Estado")
         _Case.AddWhen(New TValue("AP"), New TValue("APLICADO"))
         _Case.AddWhen(New TValue("AN"), New TValue("ANULADO"))
+        _Case.AddWhen(New TValue("RE"), New TValue("RECIBIDO"))
 
         ' Outgoing (Egreso) quantities are negated and all other types keep their sign. For
         ' example, an outflow of 5 units reports -5, so summing a warehouse's rows gives its
