@@ -95,21 +95,21 @@ Public Class TRepInv_PedidoDetalle
             Select Case _Param.Estado.ToUpper()
                 Case "RE"
                     ' Dates are compared as Ymd strings, so Fecha_Inicio and Fecha_Fin must
-                    ' use the same format. The start is inclusive and the end is exclusive.
+                    ' use the same format. Both the start and the end are inclusive.
                     .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
                 Case "GU"
                     .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
                 Case "AP"
                     .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
                 Case "AN"
                     .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
                 Case "PR"
                     .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
             End Select
             ' Rows are ordered by branch name, not branch id.
             .OrdenBy("S", "Suc_Nombre")
