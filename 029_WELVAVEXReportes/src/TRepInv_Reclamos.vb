@@ -48,7 +48,7 @@ Public Class TRepInv_Reclamos
         ' The 01/01/1900 date comes out empty, and other dates pass through unchanged.
         Dim _Query_Fecha_Solucion As New TCase(New TField("IR", "Fecha_Solucion"), New TField("IR", "Fecha_Solucion"), "Fecha_Solucion")
         With _Query_Fecha_Solucion
-            .AddWhen(New TValue("01/01/1900"), New TValue(""))
+            .AddWhen(New TValue("01/01/1900"), New TField("", "NULL"))
         End With
 
         ' A null solver becomes 0 and then an empty string. Otherwise the result is "id - name"
