@@ -41,6 +41,10 @@ Public Class TRepPre_ArticuloXPolitica
                 Return False
             End If
         Catch ex As Exception
+            Metodos.Save_Msg(Me, ex.Message, "Generar")
+            _SQL = _Store_Procedure.SQL
+            _Msg_error = ex.Message
+            Return False
         End Try
     End Function
 
