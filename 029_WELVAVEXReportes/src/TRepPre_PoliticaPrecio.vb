@@ -38,6 +38,10 @@ Public Class TRepPre_PoliticaPrecio
                 Return False
             End If
         Catch ex As Exception
+            WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, "Generar")
+            _SQL = _Store_Procedure.SQL
+            _Msg_error = ex.Message
+            Return False
 
         End Try
     End Function
