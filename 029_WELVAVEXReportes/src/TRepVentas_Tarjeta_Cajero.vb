@@ -161,8 +161,8 @@ Public Class TRepVentas_Tarjeta_Cajero : Inherits TReporteBase
     End Sub
 
     Public Overrides Function Generar() As Boolean
-        ' An exception caught here ends the function with the default Boolean value, False, and no
-        ' message is saved.
+        ' An exception caught here ends the function with False, and its message and the SQL text
+        ' are saved as on any other failure.
         Try
             Generar_Query()
             If _Union.Open Then
@@ -177,7 +177,10 @@ Public Class TRepVentas_Tarjeta_Cajero : Inherits TReporteBase
                 Return False
             End If
         Catch ex As Exception
-
+            Save_Msg(Me, ex.Message, "Generar")
+            _SQL = _Union.SQL
+            _Msg_error = ex.Message
+            Return False
         End Try
     End Function
 
