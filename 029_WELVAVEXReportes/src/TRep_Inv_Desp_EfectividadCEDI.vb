@@ -133,8 +133,8 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             ' Style 112 turns the timestamp into eight digits of year, month and day, so the time
             ' of day plays no part in the comparison.
             .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Aplicado, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            ' The upper bound is Fecha_Fin plus one day and is compared inclusively.
-            .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Aplicado, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            ' The upper bound is Fecha_Fin and is compared inclusively.
+            .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Aplicado, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         With P
@@ -155,7 +155,7 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             ' The quotes are part of the value, as with 'AP' in the suggested query.
             .Where(New TField("IDE", "Desp_Estado"), OperadoresFiltros.Igual, New TValue("'NO'"))
             .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Anulado, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Anulado, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Anulado, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         With T
@@ -178,7 +178,7 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             .Where(New TField("SE", "Sugerido_Estado"), OperadoresFiltros.Igual, New TValue("'AP'"))
             .Where(New TField("SE", "Sugerido_Tipo"), OperadoresFiltros.Igual, New TValue(1))
             .Where(New TField("Convert(varchar(10), SE.Sugerido_Fecha_Aplica, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), SE.Sugerido_Fecha_Aplica, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), SE.Sugerido_Fecha_Aplica, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Only suggestions with a positive suggested amount and a zero quantity are taken, so
             ' suggestions that already carry a quantity are left out.
             .Where(New TField("SD", "Cantidad"), OperadoresFiltros.Igual, New TValue(0))
