@@ -231,12 +231,13 @@ Public Class TRepFact_Series
 
             'Establecer filtro por fechas
             .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             'Establecer filtro artículo
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 
             'Establecer filtro sucursal
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
             'Establecer filtro de Facturas y Devoluciones
@@ -284,12 +285,13 @@ Public Class TRepFact_Series
 
             'Establecer filtro por fechas
             .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             'Establecer filtro artículo
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 
             'Establecer filtro sucursal
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
             'Establecer filtro de Facturas y Devoluciones
