@@ -183,7 +183,7 @@ Public Class TRepInv_SaldosConPrecio
         End With
 
 
-        Dim TotalExistencia As New TSum(New TField("E", "AxB_Existencia"), "AxB_Existencia")
+        Dim TotalExistencia As New TField("E", "AxB_Existencia", "AxB_Existencia")
         Dim TotalPorcentaje As New TSum(New TField("F", "Impuesto_Porcentaje"), "Impuesto_Porcentaje")
         ' Tax amount is the sum of Impuesto_Porcentaje * AxS_Precio1 / 100 over the joined sales
         ' taxes, with a null percentage counted as 0. For example, 13% on a price of 200 gives 26.
@@ -242,7 +242,7 @@ Public Class TRepInv_SaldosConPrecio
                     .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MenorIgual, New TValue(""))
                 End If
             Else
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MenorIgual, New TValue(""))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MayorIgual, New TValue(""))
             End If
 
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -255,22 +255,22 @@ Public Class TRepInv_SaldosConPrecio
             .Where(New TField("E", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
             .Where(New TField("E", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            ' The stock filter applies to the summed stock of each group, not to single rows.
+            ' The stock filter applies to the single warehouse row of each group.
             ' Codes 0 to 5 mean nonzero, positive, negative, non-negative, zero and non-positive;
             ' any other value applies no filter.
             Select Case _Param.Cantidad_Existencia
                 Case 0
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Distinto, New TValue(0))
                 Case 1
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.Mayor, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 2
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.Menor, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
                 Case 4
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.Igual, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
-                    .Having(New TSum(New TField("E", "AXB_Existencia")), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
             End Select
 
             .OrdenBy("A", "Suc_Nombre", TipoOrden.Ascendente)
