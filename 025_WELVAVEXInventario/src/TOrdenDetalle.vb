@@ -279,9 +279,10 @@ Public Class TOrdenDetalle
 
             'para totalizar el porcentaje del los impuestos
             Dim _IndRow As DataRow
-            ' This adds to whatever Porc_Impuesto already holds and does not reset it first. Taxes
+            ' This starts from 0 and adds each tax percentage. Taxes
             ' of 13 and 2 add 15. The value is never DBNull because the query wraps it in IsNull
             ' with 0.
+            _Cols.Porc_Impuesto = 0
             For Each _IndRow In vQuery.Data.Rows
                 _Cols.Porc_Impuesto += _IndRow.Item("Detalle_Impuesto_Porc")
             Next
