@@ -81,9 +81,9 @@ Partial Public Class TOrdenLocal
             v_Join.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.igual, New TField("B", "Impuesto_Id"))
             v_Join.Where(New TField("B", "Impuesto_Aplica_Venta"), OperadoresFiltros.igual, New TValue(1))
 
-            ' Inner join on the main image; IsNull below only covers a main image row whose
-            ' path is null.
-            Dim v_Join1 As New TJoin(TTipoJoin.Inner, "Articulo_Imagenes", "I", True)
+            ' Left join on the main image; IsNull below covers a line with no main image or a
+            ' main image row whose path is null.
+            Dim v_Join1 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "I", True)
             v_Join1.Where(New TField("I", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             v_Join1.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_id"))
             v_Join1.Where(New TField("I", "Imagen_Principal"), OperadoresFiltros.igual, New TValue(1))
@@ -242,6 +242,7 @@ Partial Public Class TOrdenLocal
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Try
+            _Transaccion.BeginTransaction()
             Dim Orden As Integer = _Cols.Orden_Id
             If ListOrden() Then
                 Dim estado As String = ValidaEstado_Orden()
@@ -276,6 +277,7 @@ Partial Public Class TOrdenLocal
             v_Delete_Encabezado.Where(New TField("Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
             v_Delete_Encabezado.Where(New TField("Orden_Id"), OperadoresFiltros.igual, New TValue(_Cols.Orden_Id))
             If v_Delete_Encabezado.Execute Then
+                _Transaccion.Commit()
                 Return True
             Else
                 Call Save_Msg(Me, CType(v_Delete_Encabezado, TSql).MSG_Error, "Remove")
@@ -286,6 +288,7 @@ Partial Public Class TOrdenLocal
         Catch objException As Exception
             Call Save_Msg(Me, objException.Message, objException.Source)
             _MsgError = objException.Message
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
