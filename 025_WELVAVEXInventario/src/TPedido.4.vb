@@ -91,7 +91,7 @@ Partial Public Class TPedido
     ''' <summary>
     ''' Sets each line of the order to the CEDI warehouse's existence minus committed, in raw
     ''' units with no factor conversion. Lines with no Articulo_x_Bodega row for Param.CEDI and
-    ''' Param.Bodega are left as they were.
+    ''' Param.BodegaCEDI are left as they were.
     ''' </summary>
     Public Function Actualizar_Existencia_Cedi(Param As ParamFilter) As Boolean
         Try
@@ -108,7 +108,7 @@ Partial Public Class TPedido
             MyUpdate.Where(New TField("A", "Pedido_Id"), OperadoresFiltros._igual, New TValue(Param.Pedido))
 
             MyUpdate.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros._igual, New TValue(Param.CEDI))
-            MyUpdate.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros._igual, New TValue(Param.Bodega))
+            MyUpdate.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros._igual, New TValue(Param.BodegaCEDI))
             ' These join conditions tie each order line to its own article's stock row in the
             ' same company.
             MyUpdate.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros._igual, New TField("A", "Articulo_Id"))
@@ -143,9 +143,9 @@ Partial Public Class TPedido
             Join.Where(New TField("D", "Pedido_Id"), OperadoresFiltros._igual, New TField("A", "Pedido_Id"))
 
             JoinB.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            JoinB.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TField("A", "Suc_Id"))
-            ' The warehouse is looked up under the order's own Suc_Id, while
-            ' ConsultarPedidos_X_Fechas looks it up under Cedi_Id.
+            JoinB.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TField("A", "Cedi_Id"))
+            ' The warehouse is looked up under the order's Cedi_Id, as in
+            ' ConsultarPedidos_X_Fechas.
             JoinB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros._igual, New TField("A", "Bodega_Cedi"))
 
             Dim MyQuery As New TQuery(_Transaccion.Conexion)
