@@ -193,15 +193,15 @@ Public Class TSocioFrecuenteFavoritos
                     ' A new record is created for each row so the list entries do not share one
                     ' instance.
                     Media = New TRegSocioFrecuenteFavoritos
-                    ' A DBNull in any of these columns makes the conversion throw, and the whole
-                    ' call then returns Nothing.
+                    ' A DBNull in any of these columns but the update date makes the conversion
+                    ' throw, and the whole call then returns Nothing.
                     Media.Emp_Id = CInt(rw.Item("Emp_Id"))
                     Media.Socio_Id = CInt(rw.Item("Socio_Id"))
                     Media.Servicio_Id = CInt(rw.Item("Servicio_Id"))
                     Media.Favorito_Referencia = CStr(rw.Item("Favorito_Referencia"))
                     Media.Favorito_Mes = CInt(rw.Item("Favorito_Mes"))
                     Media.Favorito_Dia = CInt(rw.Item("Favorito_Dia"))
-                    Media.Favorito_Fec_Actualizacion = CDate(rw.Item("Favorito_Fec_Actualizacion"))
+                    If Not IsDBNull(rw.Item("Favorito_Fec_Actualizacion")) Then Media.Favorito_Fec_Actualizacion = CDate(rw.Item("Favorito_Fec_Actualizacion"))
                     res.Add(Media)
                 Next
             Else
