@@ -58,9 +58,9 @@ Public Class TRegFact_VentasMensualesDetallado
             If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            ' One day is added to the end date so rows timed after midnight on the last day still
-            ' fall inside the range.
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            ' One day is added to the end date, compared with <, so rows timed after midnight on the
+            ' last day still fall inside the range and none of the next day does.
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         ' Ticket details use the same key column names as invoice details, so both joins are built
@@ -99,7 +99,7 @@ Public Class TRegFact_VentasMensualesDetallado
             If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         Dim Union As New TUnion(_Transaccion.Conexion)
