@@ -237,6 +237,10 @@ static class Translator
                 int part = Next(t, n);
                 if (part > 0 && t[part].Kind == K.Word)
                     t[part] = Raw("'" + (DateParts.TryGetValue(t[part].Text, out var name) ? name : t[part].Text.ToLowerInvariant()) + "'");
+                // A date given as a number is that many days after 1900-01-01: DATEDIFF(wk, 0, d), DATEADD(wk, n, 0)
+                int day = tok.Is("datediff") ? Next(t, Next(t, part)) : tok.Is("dateadd") ? Prev(t, Close(t, n)) : -1;
+                if (day > 0 && t[day].Kind == K.Num && (Prev(t, day) is int c && c > part && t[c].IsSym(",")) && (NextTok(t, day).IsSym(",") || NextTok(t, day).IsSym(")")))
+                    t[day] = Raw("(timestamp '1900-01-01' + " + t[day].Text + " * interval '1 day')");
             }
             else if (tok.Is("as") && n > 0 && t[n].Kind == K.Str) t[n] = Identifier(t[n].Text.Trim('\'').Replace("''", "'"));
             else if (tok.Is("format") && n > 0 && t[n].IsSym("(")) t[i] = Raw("sql_format");
