@@ -120,4 +120,38 @@ Public Class Mends88H5Tests
         Assert.True(vReporte.Generar(), vReporte.Msg_error)
         Assert.Equal({1, 2}, vReporte.Datos.Tables(0).Rows.Cast(Of DataRow).Select(Function(f) CDate(f("Comision_Fecha")).Day).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub Descuento_financiero_resumido_suma_solo_las_casas_pedidas()
+        Const Emp = 28506
+        Borrar(Emp, "Parametro", "Sucursal", "Zona", "Nivel3", "Cliente", "Tipo_Cliente", "Articulo", "Departamento", "Casa",
+            "Ticket_Encabezado", "Ticket_Detalle", "Ticket_Detalle_Descuento")
+        Insertar("Parametro", "Emp_Id", Emp, "Parametro_Nombre", "Formato_Pais", "Parametro_Valor", "2")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro", "Zona_Id", 1, "Nivel1_Id", 1, "Nivel2_Id", 1, "Nivel3_Id", 1)
+        Insertar("Zona", "Emp_Id", Emp, "Zona_Id", 1, "Zona_Nombre", "Norte")
+        Insertar("Nivel3", "Emp_Id", Emp, "Nivel1_Id", 1, "Nivel2_Id", 1, "Nivel3_Id", 1, "Nivel3_Nombre", "Urbano")
+        Insertar("Tipo_Cliente", "Emp_Id", Emp, "Tipo_Id", 1, "Tipo_Nombre", "Contado")
+        Insertar("Cliente", "Emp_Id", Emp, "Cliente_Id", 1, "Cliente_Nombre", "Luis", "Tipo_Id", 1)
+        Insertar("Departamento", "Emp_Id", Emp, "Depto_Id", 1, "Depto_Nombre", "Farmacia")
+        ' Article D1 of house 1 and D2 of house 2, one ticket each.
+        For Each vCasa In {1, 2}
+            Insertar("Casa", "Emp_Id", Emp, "Casa_Id", vCasa, "Casa_Nombre", "Casa " & vCasa)
+            Insertar("Articulo", "Emp_Id", Emp, "Articulo_Id", "D" & vCasa, "Articulo_Nombre", "Jarabe " & vCasa, "Depto_Id", 1,
+                "Casa_Id", vCasa, "Categoria_Id", 1, "SubCategoria_Id", 1)
+            Insertar("Ticket_Encabezado", "Emp_Id", Emp, "TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", vCasa, "Cliente_Id", 1,
+                "Factura_Fecha", New Date(2029, 2, 1, 10, 0, 0), "Usuario_Id", 1, "Factura_Origen", "FA")
+            Insertar("Ticket_Detalle", "Emp_Id", Emp, "TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", vCasa, "Detalle_Id", 1,
+                "Articulo_Id", "D" & vCasa, "Detalle_Cantidad", 2, "Detalle_Precio_Unitario", 100, "Detalle_Descuento_Monto", 15,
+                "Detalle_Costo_Unitario", 60, "Detalle_Desc_Financiero_Monto", 4, "Detalle_Comision_Adm_Seguro", 2, "Detalle_AcumMonedero", 1)
+            Insertar("Ticket_Detalle_Descuento", "Emp_Id", Emp, "TipoDoc_Id", 1, "Suc_Id", 1, "Caja_Id", 1, "Factura_Id", vCasa,
+                "Articulo_Id", "D" & vCasa, "Descuento_Origen", 6, "Descuento_Porcentaje", 10)
+        Next
+
+        Dim vReporte As New TRegFact_Descuento_Financiero(New TParamRep With {.Empresa = Emp, .Sucursales = "1", .Detallado = False,
+            .TiposDeCliente = "1", .Departamentos = "1", .Subcategorias = "1,1", .Casas = "1",
+            .Fecha_Inicio = New Date(2029, 2, 1), .Fecha_Fin = New Date(2029, 2, 1)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables(0).Rows.Cast(Of DataRow))
+        Assert.Equal(190.0, CDbl(vFila("Venta Neta")))
+    End Sub
 End Class
