@@ -154,4 +154,24 @@ Public Class Mends88H5Tests
         Dim vFila = Assert.Single(vReporte.Datos.Tables(0).Rows.Cast(Of DataRow))
         Assert.Equal(190.0, CDbl(vFila("Venta Neta")))
     End Sub
+
+    <Fact>
+    Public Sub Cliente_frecuente_da_una_fila_por_cliente_con_todos_sus_pedidos()
+        Const Emp = 28508
+        Borrar(Emp, "Cliente", "Exp_Cliente", "Exp_Orden_Encabezado")
+        Insertar("Cliente", "Emp_Id", Emp, "Cliente_Id", 1, "Cliente_Nombre", "Rosa")
+        Insertar("Exp_Cliente", "Emp_Id", Emp, "Cliente_Id", 1, "Cliente_Ultima_Orden", "2")
+        ' Two completed orders of the same day, at 9 and at 15 hours.
+        For Each vOrden In {1, 2}
+            Insertar("Exp_Orden_Encabezado", "Emp_Id", Emp, "CC_Id", 1, "Orden_Id", vOrden, "Cliente_Id", 1, "Estatus_Id", "T",
+                "Orden_Inicio_Registro", New Date(2029, 2, 1, 3 + 6 * vOrden, 0, 0), "Orden_Total", 25)
+        Next
+
+        Dim vReporte As New TRepExp_ClienteFrecuente(New TParamRep With {.Empresa = Emp,
+            .Fecha_Inicio = New Date(2029, 2, 1), .Fecha_Fin = New Date(2029, 2, 2)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables("ClienteFrecuente").Rows.Cast(Of DataRow))
+        Assert.Equal(2, CInt(vFila("Pedidos")))
+        Assert.Equal(50.0, CDbl(vFila("Total")))
+    End Sub
 End Class
