@@ -156,8 +156,8 @@ Public Class TRepFact_VentasDetalleMonedero
             .Where(New TField("P", "Categoria_Id"), OperadoresFiltros._Igual, New TField("Q", "Categoria_Id"))
         End With
 
-        Dim CaseCodPrincipal As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Codigo_Principal"), "Articulo_Codigo_Principal")
-        CaseCodPrincipal.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id"))
+        Dim CaseCodPrincipal As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Id"), "Articulo_Codigo_Principal")
+        CaseCodPrincipal.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Codigo_Principal"))
 
         ' Factura_Origen codes become channel names. For example, EX becomes Domicilio. Any
         ' other code gets the value passed to the constructor.
