@@ -215,8 +215,8 @@ Public Class TRepFact_VentasXCategoriaDomicilio
         End If
 
         'Casos
-        Dim cCodInterno As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Codigo_Principal"), "'ID Artículo'")
-        cCodInterno.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id"))
+        Dim cCodInterno As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Id"), "'ID Artículo'")
+        cCodInterno.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Codigo_Principal"))
         Dim ExpVentaTotal = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.MULTIPLICACION, New TField("A", "Detalle_Precio_Unitario"))
         ' The discount is subtracted from the unit price, so this formula treats
         ' Detalle_Descuento_Monto as a per-unit amount.
