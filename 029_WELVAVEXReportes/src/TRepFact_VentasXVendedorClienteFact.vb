@@ -78,11 +78,11 @@ Public Class TRepFact_VentasXVendedorClienteFact
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             ' Only document types in this set are reported.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Like, New TConjunto("1,4,3,5"))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.In, New TConjunto("1,4,3,5"))
 
-            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Like, New TConjunto(_Param.Sucursales))
+            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
 
-            .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.Like, New TConjunto(_Param.Vendedores))
+            .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.In, New TConjunto(_Param.Vendedores))
 
             .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, so an invoice timed late on the last
@@ -97,8 +97,8 @@ Public Class TRepFact_VentasXVendedorClienteFact
 
             ' Client and article filters are added only when a subset was chosen, so "all" needs
             ' no list.
-            If Not _Param.TodosClientes Then .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.Like, New TConjunto(_Param.Clientes))
-            If Not _Param.TodosArticulos Then .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(_Param.Articulos))
+            If Not _Param.TodosClientes Then .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.In, New TConjunto(_Param.Clientes))
+            If Not _Param.TodosArticulos Then .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
 
         End With
 
