@@ -96,10 +96,10 @@ Public Class TRepFact_EquivalenciaMedidas
             .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
             '///////////
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.Mayor, New TValue(_Param.Fecha_Inicio))
-            ' Both bounds are strict, so documents dated exactly Fecha_Inicio or Fecha_Fin are
-            ' left out. The comparison is on the date rendered as a Julian-format string.
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            ' Both bounds are inclusive, so documents dated Fecha_Inicio or Fecha_Fin are counted.
+            ' The comparison is on the date rendered as a Julian-format string.
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
             ' Header and detail are matched on all five key columns. Dropping any one pairs
             ' details with the wrong document.
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TField("FD", "Emp_id"))
@@ -192,8 +192,8 @@ Public Class TRepFact_EquivalenciaMedidas
             .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
             '///////////
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.Mayor, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TField("FD", "Emp_id"))
             .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Id"))
             .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Id"))
