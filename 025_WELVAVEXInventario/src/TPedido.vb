@@ -139,13 +139,13 @@ Partial Public Class TPedido
 
 	''' <summary>
 	''' Lists the lines of the order keyed by _Cols into a table named "Detalle" in _Data. The join
-	''' on Articulo_Imagenes is inner and requires Imagen_Principal = 1, so a line whose article has
-	''' no main image is left out of the list.
+	''' on Articulo_Imagenes is a left join on Imagen_Principal = 1, so a line whose article has no
+	''' main image is listed with an empty Imagen_Url.
 	''' </summary>
 	Public Function Detalle_Lista_Entrada_Inventario() As Boolean
 		Try
 
-			Dim join As New TJoin(TTipoJoin.Inner, "Articulo_Imagenes", "I", True)
+			Dim join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "I", True)
 			join.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 			join.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 			join.Where(New TField("I", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
@@ -162,8 +162,7 @@ Partial Public Class TPedido
 			Query.Selected(New TField("A", "Detalle_Cantidad"))
 			Query.Selected(New TField("A", "Detalle_Estado"))
 			Query.Selected(New TField("B", "Articulo_Decimales"))
-			' Only a null Imagen_Path becomes an empty string here. A missing image row already
-			' dropped the line through the inner join.
+			' A missing main image row or a null Imagen_Path becomes an empty string here.
 			Query.Selected(New TIsNull(New TField("I", "Imagen_Path", "Imagen_Url"), New TValue(""), "Imagen_Url"))
 
 			Query.From(New TFrom("Pedido_Detalle", "A", True))
