@@ -77,8 +77,7 @@ Public Class TPrecioArticuloExcedenCosto
     End Function
 
     ''' <summary>
-    ''' Only Emp_Id is filtered. Every recorded article of that company is deleted, across all
-    ''' imports.
+    ''' Deletes the article of Col from its import in its company.
     ''' </summary>
     Public Overrides Function Remove() As Boolean
         Dim Sql As WELVAVEX.AccesoDatos.TDelete
@@ -86,6 +85,8 @@ Public Class TPrecioArticuloExcedenCosto
             Sql = New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             Sql.Table = "Precio_Articulo_Exceden_Costo"
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("Articulo_Importacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Importacion_id))
+            Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_id))
             If Sql.Execute = True Then Return True Else Save_Msg(Me, Sql.MSG_Error, "Remove") : _MsgError = Sql.MSG_Error : Return False
         Catch ex As Exception
             Save_Msg(Me, ex.Message, "Remove")
