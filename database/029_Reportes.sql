@@ -266,7 +266,11 @@ CREATE TABLE Factura_Detalle_Alerta (
     Suc_Id int NULL,
     Caja_Id int NULL,
     Factura_Id bigint NULL,
-    Tipo_Alerta_Id int NULL
+    Tipo_Alerta_Id int NULL,
+    Detalle_Alerta_Nombre varchar(200) NULL,
+    Detalle_Tipo_Alerta_Nombre varchar(200) NULL,
+    Detalle_Tipo_Alerta_Prioridad int NULL,
+    Detalle_Alerta_Color varchar(200) NULL
 )
 GO
 -- Factura_Detalle_Aseguradora (TRegFact_Aseguradora.vb:104).
