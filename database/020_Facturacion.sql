@@ -1310,7 +1310,7 @@ CREATE TABLE Exp_Ubicacion (
     Ubicacion_Codigo_Postal varchar(255) NULL,
     Ubicacion_Principal bit NULL,
     Ubicacion_Telefono varchar(255) NULL DEFAULT '0',
-    Ubicacion_Direccion_Id int NULL
+    Ubicacion_Direccion_Id int IDENTITY(1,1) NOT NULL
 )
 GO
 

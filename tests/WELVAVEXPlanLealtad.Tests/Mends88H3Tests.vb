@@ -82,24 +82,17 @@ Public Class Mends88H3Tests
         Assert.False(vRepetida.Insert())
         Assert.Contains("ya existe", vRepetida.MSG_Error)
 
-        ' Read with a query: the stand-in leaves Ubicacion_Direccion_Id, which the lists read, empty.
-        Dim vPrincipal As New TQuery(Conexion())
-        vPrincipal.Selected(New TField("A", "Ubicacion_Principal"))
-        vPrincipal.From(New TFrom("Exp_Ubicacion", "A"))
-        vPrincipal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(28304))
-        vPrincipal.Where(New TField("A", "Socio_Id"), OperadoresFiltros.Igual, New TValue(vSocio))
-        Assert.True(vPrincipal.Open(), vPrincipal.MSG_Error)
-        Assert.True(CBool(Assert.Single(vPrincipal.Data.Rows.Cast(Of DataRow))("Ubicacion_Principal")))
+        Assert.True(Assert.Single(Direccion(28304, vSocio, "").Lista_Por_Socio()).Ubicacion_Principal)
     End Sub
 
     <Fact>
     Public Sub DireccionesDeLaEmpresa_SeListanConLasQueNoTienenSocio()
         ' An address as the Express part writes it (019 TUbicacion): no member, company, postal code,
-        ' main flag or phone; its Ubicacion_Direccion_Id is given here, as the stand-in assigns none.
+        ' main flag or phone.
         Dim vNombre As String = "Express " & Numero()
         Dim vExpress As New TInsert(Conexion())
         vExpress.Table = "Exp_Ubicacion"
-        For Each vPar In {("Emp_Id", CObj(28305)), ("Ubicacion_Direccion_Id", Numero()), ("Ubicacion_Id", "1"), ("Ubicacion_Nombre", vNombre),
+        For Each vPar In {("Emp_Id", CObj(28305)), ("Ubicacion_Id", CObj("1")), ("Ubicacion_Nombre", vNombre),
                           ("Nivel1_Id", 1), ("Nivel2_Id", 1), ("Nivel3_Id", 1), ("Ubicacion_Barrio", "Centro")}
             vExpress.Into(vPar.Item1, New TValue(vPar.Item2))
         Next
