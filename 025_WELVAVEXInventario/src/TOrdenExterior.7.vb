@@ -29,7 +29,9 @@ Partial Public Class TOrdenExterior
 
             ' The dollar column below reads _Moneda_Tipo_Cambio, so this call has to stay ahead of
             ' the insert.
-            Cargar_Moneda()
+            If Not Cargar_Moneda() Then
+                Return False
+            End If
 
             With lComando
                 .Table = "Orden_Exterior_Encabezado"
