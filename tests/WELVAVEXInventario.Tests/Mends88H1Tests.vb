@@ -1,7 +1,8 @@
 Imports WELVAVEX.Inventario
+Imports WELVAVEX.AccesoTablas
 Imports Xunit
 
-''' <summary>Inventory movements (issue 88): companies 28100-28199.</summary>
+''' <summary>Inventory movements and purchase orders (issue 88): companies 28100-28199.</summary>
 Public Class Mends88H1Tests
     Private Shared ReadOnly _Azar As New Random()
 
@@ -91,5 +92,39 @@ Public Class Mends88H1Tests
         vOrden.Data = vDatos
         Assert.True(vOrden.Insert(), vOrden.MSG_Error)
         Assert.Equal("NA", Escalar("Select Orden_Estado_Interfaz From Orden_Local_Encabezado Where Emp_Id = @p0 And Orden_Id = @p1", vEmpresa, vOrden.Col.Orden_Id))
+    End Sub
+
+    <Fact>
+    Public Sub OrdenDetalle_Scanea_DosVeces_DejaElImpuestoDelArticulo()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "S88-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim vArticulo As New WELVAVEX.Catalogos.TArticulo(Conexion())
+        vArticulo.Col.Initialize()
+        vArticulo.Col.Emp_Id = vEmpresa
+        vArticulo.Col.Articulo_Id = vCodigo
+        vArticulo.Col.Nombre = "Escaneado 88"
+        vArticulo.Col.Articulo_Nuevo_Eco_FecInicial = Today
+        vArticulo.Col.Articulo_Nuevo_Eco_FecFinal = Today
+        Assert.True(vArticulo.Insert(), vArticulo.MSG_Error)
+        ' Supplier 5, agency 1, warehouse 1 of branch 1, and one purchase tax of 13%.
+        Escalar("Insert Into Articulo_x_Proveedor_Agencia (Emp_Id, Articulo_Id, Prov_Id, Agencia_Id, AxPA_Parte, AxPA_Costo, AxPA_Desc_Financiero, AxPA_Desc_Comercial, AxPA_Disponible, " &
+                "AxPA_Factor_Empaque, AxPA_Impuesto_Especifico, AxPA_Monto_Estiba, AxPA_Bonificacion_Monto, AxPA_Precio_Maximo) Values (@p0, @p1, 5, 1, '', 200, 0, 0, 1, 1, 0, 0, 0, 0)", vEmpresa, vCodigo)
+        Escalar("Insert Into Articulo_x_Proveedor (Emp_Id, Articulo_Id, Prov_Id, Prov_Parte, Prov_Principal, Prov_costo, Prov_Desc_Financiero, Prov_Desc_Comercial, Prov_Disponible, " &
+                "Prov_Factor_Empaque, Prov_Impuesto_Especifico, Prov_Monto_Estiba, Prov_Bonificacion_Monto, Prov_Precio_Maximo) Values (@p0, @p1, 5, '', 1, 200, 0, 0, 1, 1, 0, 0, 0, 0)", vEmpresa, vCodigo)
+        Escalar("Insert Into Articulo_x_Compra (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxC_Existencia_Total, AxC_Transito, AxC_Promedio_Diario, AxC_Promedio_Diario_60, AxC_Promedio_Diario_90, " &
+                "AxC_Promedio_Estacion, AxC_Promedio_Utilidad_Diario, AxC_ABC, AxC_ABC_Auto, AxC_Activo, AxC_Rotacion_Dias, AxC_Rotacion_Maximo, AxC_Rotacion_Minimo, AxC_Fec_Actualizacion, " &
+                "AxC_Cantidad_Minima) Values (@p0, 1, 1, @p1, 0, 0, 0, 0, 0, 0, 0, '0', '0', 1, 0, 0, 0, GetDate(), 0)", vEmpresa, vCodigo)
+        Escalar("Insert Into Articulo_X_Bodega (Emp_Id, Suc_Id, Bodega_Id, Articulo_Id, AxB_Existencia, AxB_Fec_Ult_Compra, AxB_Cant_Ult_Compra) Values (@p0, 1, 1, @p1, 0, GetDate(), 0)", vEmpresa, vCodigo)
+        Escalar("Insert Into Impuesto_Articulo (Emp_id, Articulo_Id, Impuesto_id) Values (@p0, @p1, 1)", vEmpresa, vCodigo)
+        If CInt(Escalar("Select Count(*) From Impuesto_Sucursal Where Emp_id = @p0 And Impuesto_id = 1 And Suc_Id = 1", vEmpresa)) = 0 Then
+            Escalar("Insert Into Impuesto_Sucursal (Emp_id, Impuesto_id, Suc_Id, Impuesto_Porcentaje, Impuesto_Aplica_Compra) Values (@p0, 1, 1, 13, 1)", vEmpresa)
+        End If
+
+        Dim vLinea As New TOrdenDetalle(Conexion())
+        vLinea.Col = New TRegOrdenDetalle With {.Emp_id = vEmpresa, .Suc_id = 1, .Bod_id = 1, .Prov_id = 5, .Art_id = vCodigo, .Agencia = 1}
+        Assert.True(vLinea.Scanea(False), vLinea.Col.MsgError)
+        ' A rescan of the same line, as the screen sends it back, keeps 13%.
+        Assert.True(vLinea.Scanea(False), vLinea.Col.MsgError)
+        Assert.Equal(13.0, CDbl(vLinea.Col.Porc_Impuesto))
     End Sub
 End Class
