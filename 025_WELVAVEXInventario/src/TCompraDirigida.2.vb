@@ -238,8 +238,9 @@ Partial Public Class TCompraDirigida
                 Return False
             End If
 
-            ' Adds the sum of all applicable tax percentages to the current Porc_Impuesto.
-            ' Example: 13 and 2 add 15. No rows add nothing.
+            ' Porc_Impuesto starts from 0 and takes the sum of all applicable tax
+            ' percentages. Example: 13 and 2 give 15. No rows give 0.
+            _Det.Porc_Impuesto = 0
             For Each fila As DataRow In _tabla.Data.Rows
                 _Det.Porc_Impuesto += fila.Item("Detalle_Impuesto_Porc")
             Next
