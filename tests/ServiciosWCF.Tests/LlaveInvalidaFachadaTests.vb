@@ -3,10 +3,10 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Issue 84: façade calls (015) that answered an empty, successful-looking result when the
+''' Façade calls (015) that answer an error, not an empty, successful-looking result, when the
 ''' caller's key no longer validates.
 ''' </summary>
-Public Class Mends84FachadaTests
+Public Class LlaveInvalidaFachadaTests
     Implements IClassFixture(Of RegistroPlanLealtad), IClassFixture(Of RegistroSistemas), IClassFixture(Of RegistroCatalogoAux23)
 
     Private Const LlaveVencida As String = "llave-que-no-existe-84"

@@ -5,11 +5,11 @@ Imports ServiciosWCF
 Imports WELVAVEX.AccesoTablas
 
 ''' <summary>
-''' Issue 86's mends of inventory parts (025) through the façade and services as the site creates
+''' Inventory parts (025) through the façade and services as the site creates
 ''' them, with a token from the seeded login. Companies 86700-86799 (one at random a run) are these
 ''' tests' own.
 ''' </summary>
-Public Class Mends86H7Tests
+Public Class DespachoDemandaYFacturaTests
     Implements IClassFixture(Of RegistroInventario)
 
     Private Shared Function Token() As String

@@ -4,9 +4,9 @@ Imports WELVAVEX.Reportes
 Imports Xunit
 
 ''' <summary>
-''' Cases of issue 88 (h7): companies 28700-28799, a branch of its own per test and run.
+''' Inventory reports: companies 28700-28799, a branch of its own per test and run.
 ''' </summary>
-Public Class Mends88H7Tests
+Public Class ReportesInventarioTests
     Implements IClassFixture(Of RegistroOperacion)
 
     Private Shared _Ultimo As Integer

@@ -4,10 +4,10 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Issue 86 mends of the register closing through WCFFacturacion and WCFCuentasXCobrar as the site
+''' The register closing through WCFFacturacion and WCFCuentasXCobrar as the site
 ''' creates them, with a token from the seeded login. Company 86399 is these tests' own.
 ''' </summary>
-Public Class Mends86H3Tests
+Public Class DocumentosCierreTests
     Implements IClassFixture(Of RegistroFacturacion)
 
     Private Shared Function Token() As String

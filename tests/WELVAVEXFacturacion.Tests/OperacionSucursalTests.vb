@@ -5,10 +5,10 @@ Imports WELVAVEX.Facturacion
 Imports Xunit
 
 ''' <summary>
-''' Issue 86 mends of the register and branch sessions of part 020 over the SQL Server stand-in,
+''' The register and branch sessions of part 020 over the SQL Server stand-in,
 ''' in companies 86300-86399.
 ''' </summary>
-Public Class Mends86CajaTests
+Public Class OperacionSucursalTests
 
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")

@@ -3,12 +3,12 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Issue 86 mends of part 020 (helper h1) through WCFFacturacion, as the site calls it. The range
-''' 86100-86199 given for these tests does not fit the smallint Emp_Id of the service-payment tables,
+''' External service payments of part 020 through WCFFacturacion, as the site calls it. The range
+''' 86100-86199 of these tests does not fit the smallint Emp_Id of the service-payment tables,
 ''' so the sales are of the seeded company 1 with numbers of their own, 861xxxx, at random so re-runs
 ''' find them free.
 ''' </summary>
-Public Class Mends86H1Tests
+Public Class ServicioExternoTests
     Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroInventario)
 
     Private Shared ReadOnly Numero As Integer = 8610000 + New Random().Next(0, 9999)

@@ -2,8 +2,8 @@ Imports WELVAVEX.Inventario
 Imports WELVAVEX.AccesoTablas
 Imports Xunit
 
-''' <summary>Inventory movements and purchase orders (issue 88): companies 28100-28199.</summary>
-Public Class Mends88H1Tests
+''' <summary>Inventory movements and purchase orders: companies 28100-28199.</summary>
+Public Class MovimientoYOrdenTests
     Private Shared ReadOnly _Azar As New Random()
 
     Private Function Empresa_Nueva() As Integer

@@ -2,8 +2,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.EXPRESS
 Imports Xunit
 
-''' <summary>Cases of issue 84's mends in part 019.</summary>
-Public Class Mends84Tests
+''' <summary>Delivery locations and branch zones of part 019.</summary>
+Public Class UbicacionYSucursalZonaTests
 
     <Fact>
     Public Sub Ubicacion_Alta_NumeraTrasLasUbicacionesDeLaEmpresa_YSeLista()

@@ -7,8 +7,8 @@ Imports Xunit
 ' ReciboTests and these tests share the Interfaz_Financiera setting, so the assembly's tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-' Issue 84. Company 16400 belongs to these tests (16408 is the other company); each test clears its own rows first.
-Public Class Mends84Tests
+' Company 16400 belongs to these tests (16408 is the other company); each test clears its own rows first.
+Public Class CobradorYNotaCreditoTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
 

@@ -5,7 +5,7 @@ Imports WELVAVEX.InterfazConta
 Imports Xunit
 
 ' Companies 86400-86499 belong to these tests; each test clears its own rows first.
-Public Class Mends86Tests
+Public Class TipoAsientoYCuentasSapTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
 

@@ -4,11 +4,11 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Issue 86's mends of the inventory adjustments and the import-costing invoices, through
+''' The inventory adjustments and the import-costing invoices, through
 ''' WCFInventario as the site creates it, with a token from the seeded login. Companies 86500-86599
 ''' from a random start.
 ''' </summary>
-Public Class Mends86H5Tests
+Public Class AjustesYCalculoFacturasTests
     Implements IClassFixture(Of RegistroInventario)
 
     Private Shared _Ultima As Integer = 86500 + New Random().Next(0, 90)

@@ -4,9 +4,9 @@ Imports WELVAVEX.Reportes
 Imports Xunit
 
 ''' <summary>
-''' Sales reports of issue 88 (helper 6): companies 28600 to 28699, whose rows each case clears first.
+''' Sales reports: companies 28600 to 28699, whose rows each case clears first.
 ''' </summary>
-Public Class Mends88H6Tests
+Public Class ReportesVentasTests
     Implements IClassFixture(Of RegistroOperacion)
 
     Private Shared ReadOnly _Dia As New Date(2029, 9, 10)

@@ -2,8 +2,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Inventario
 Imports Xunit
 
-''' <summary>Counts of goods (issue 86): companies 86600-86699.</summary>
-Public Class Mends86ConteoTests
+''' <summary>Counts of goods: companies 86600-86699.</summary>
+Public Class ConteoLotesTests
     Private Shared ReadOnly _Azar As New Random()
 
     Private Function Empresa_Nueva() As Integer

@@ -5,9 +5,9 @@ Imports WELVAVEX.Facturacion
 Imports Xunit
 
 ''' <summary>
-''' Issue 86 mends of TFacturaLinea and TMonitorValores (part 020) over the SQL Server stand-in, in companies 86200-86299.
+''' TFacturaLinea and TMonitorValores (part 020) over the SQL Server stand-in, in companies 86200-86299.
 ''' </summary>
-Public Class Mends86FacturaLineaTests
+Public Class FacturaLineaTests
 
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")

@@ -2,8 +2,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Ecommerce
 Imports Xunit
 
-''' <summary>Issue 84: faults of part 018 that a run shows.</summary>
-Public Class Mends84Tests
+''' <summary>Article pictures, branches and shipping charges of part 018.</summary>
+Public Class ImagenSucursalYGastoEnvioTests
 
     ''' <summary>Removing a picture by its id keeps another article's picture with the same path.</summary>
     <Fact>

@@ -4,8 +4,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Indicadores
 Imports Xunit
 
-''' <summary>Mends of issue 86; rows of these tests carry ids and types of 86400-86499.</summary>
-Public Class Mends86Tests
+''' <summary>Indicator controls and dashboard details; rows of these tests carry ids and types of 86400-86499.</summary>
+Public Class ControlYDetalleTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
 

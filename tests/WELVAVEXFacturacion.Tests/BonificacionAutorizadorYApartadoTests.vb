@@ -5,9 +5,9 @@ Imports WELVAVEX.Facturacion
 Imports Xunit
 
 ''' <summary>
-''' Issue 84 mends of part 020 over the SQL Server stand-in, in companies 22000-22899.
+''' Bonuses, authorizer closings, option bars and layaways of part 020 over the SQL Server stand-in, in companies 22000-22899.
 ''' </summary>
-Public Class Mends84Tests
+Public Class BonificacionAutorizadorYApartadoTests
 
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")

@@ -4,9 +4,9 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Precio
 Imports Xunit
 
-''' <summary>Issue 88 (h4): price tables that change or delete only the row asked for, and calls repeated on one
+''' <summary>Price tables that change or delete only the row asked for, and calls repeated on one
 ''' object, in companies 28400-28499 of the SQL Server stand-in.</summary>
-Public Class Mends88H4Tests
+Public Class PoliticaYCostoTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
     ' A random start, then one more a call: no two tests of a run share a company.

@@ -4,10 +4,10 @@ Imports WELVAVEX.Reportes
 Imports Xunit
 
 ''' <summary>
-''' Reports of issue 88 (helper h5). Each test has a company of its own (28500 on), whose rows it
+''' Reports of sales, costs and closings. Each test has a company of its own (28500 on), whose rows it
 ''' deletes first, so a run again finds only its own data.
 ''' </summary>
-Public Class Mends88H5Tests
+Public Class ReportesFacturacionTests
     Implements IClassFixture(Of RegistroOperacion)
 
     Private Shared Function Conexion() As Acceso_Generico

@@ -4,8 +4,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.FacturacionElectronica
 Imports Xunit
 
-''' <summary>Mends of issue 86; rows of these tests carry ids of 86400-86499.</summary>
-Public Class Mends86Tests
+''' <summary>Cantons of the e-invoicing catalogues; rows of these tests carry ids of 86400-86499.</summary>
+Public Class CantonTests
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
 

@@ -2,8 +2,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.Inventario
 Imports Xunit
 
-''' <summary>Orders, special orders, production components and claims (issue 88): companies 28200-28299.</summary>
-Public Class Mends88H2Tests
+''' <summary>Orders, special orders, production components and claims: companies 28200-28299.</summary>
+Public Class PedidoYProduccionTests
     Private Shared _Siguiente As Integer = New Random().Next(0, 100)
 
     ''' <summary>A company no other case of this run uses.</summary>

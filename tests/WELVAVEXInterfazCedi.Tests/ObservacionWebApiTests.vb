@@ -3,8 +3,8 @@ Imports WELVAVEX.InterfazCedi
 Imports WELVAVEX.InterfazCedi.Models
 Imports Xunit
 
-''' <summary>Mends of issue 86; documents of these tests carry numbers of 86400-86499.</summary>
-Public Class Mends86Tests
+''' <summary>Remarks sent to the CEDI web API; documents of these tests carry numbers of 86400-86499.</summary>
+Public Class ObservacionWebApiTests
     Implements IClassFixture(Of ApiCedi)
 
     Private ReadOnly _Api As ApiCedi

@@ -3,8 +3,8 @@ Imports WELVAVEX.AccesoTablas
 Imports WELVAVEX.PlanLealtad
 Imports Xunit
 
-''' <summary>Issue 88 (h3): rows of one company, member or address are left as they are when another is written, in companies 28300-28399.</summary>
-Public Class Mends88H3Tests
+''' <summary>Rows of one company, member or address are left as they are when another is written, in companies 28300-28399.</summary>
+Public Class SocioYDireccionTests
     Private Shared ReadOnly _Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")
     Private Shared ReadOnly _Azar As New Random()

@@ -6,11 +6,11 @@ Imports WELVAVEX.Facturacion
 Imports Xunit
 
 ''' <summary>
-''' Issue 86 mends of the send queue PV_Cola_Envio_Correo (helper h1). The jobs carry the company as
-''' a Short, which the range 86100-86199 given for these tests overflows, so they use its tenth,
+''' The send queue PV_Cola_Envio_Correo. The jobs carry the company as
+''' a Short, which the range 86100-86199 overflows, so they use its tenth,
 ''' companies 8610-8619. The jobs read the whole queue, so each test takes its entry out again when it ends.
 ''' </summary>
-Public Class Mends86FacturaTests
+Public Class ColaEnvioCorreoTests
 
     Private Shared ReadOnly Cadena As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION"),
         "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5")

@@ -2,10 +2,10 @@ Imports Xunit
 Imports ServiciosWCF
 
 ''' <summary>
-''' Issue 84's mends of the inventory façade (TInventario) through WCFInventario as the site creates
+''' Errors of the inventory façade (TInventario) through WCFInventario as the site creates
 ''' it, with a token from the seeded login. Companies 84200-84299 (one at random a run) hold no orders.
 ''' </summary>
-Public Class Mends84InventarioTests
+Public Class InventarioErroresTests
     Implements IClassFixture(Of RegistroInventario)
 
     Private Shared Function Token() As String
