@@ -9,7 +9,7 @@ Imports ServiciosWCF
 ''' shared Parametro_Generales: each test puts back what it changes. Companies 25600-25699 are
 ''' these tests' own.
 ''' </summary>
-Public Class Servicios25MasTests
+Public Class ServiciosParametrosTests
     Implements IClassFixture(Of RegistroSistemas)
 
     Private Shared Function Token() As String

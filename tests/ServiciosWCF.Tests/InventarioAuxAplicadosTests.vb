@@ -7,7 +7,7 @@ Imports ServiciosWCF
 ''' handheld inventory movements, pre-invoices and quotes saved and read back), through the services as the site creates them, with a token
 ''' from the seeded login. Companies 2250-2259.
 ''' </summary>
-Public Class InventarioAuxMas2Tests
+Public Class InventarioAuxAplicadosTests
     Implements IClassFixture(Of RegistroInventario)
 
     Private Shared Function Token() As String

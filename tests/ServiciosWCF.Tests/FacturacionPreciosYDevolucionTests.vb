@@ -6,7 +6,7 @@ Imports ServiciosWCF
 ''' Further jobs of WCFFacturacion and WCFPreventa, through the services as the site creates
 ''' them, with a token from the seeded login. Companies 15130-15149 are these tests' own.
 ''' </summary>
-Public Class FacturacionMas2Tests
+Public Class FacturacionPreciosYDevolucionTests
     Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo)
 
     Private Shared Function Token() As String

@@ -8,7 +8,7 @@ Imports ServiciosWCF
 ''' the service classes as the site creates them, with a token from the seeded login, over the
 ''' stand-in (every system's registry key points at it). Companies 25500-25599 are these tests' own.
 ''' </summary>
-Public Class Servicios25Tests
+Public Class ServiciosArticuloYLealtadTests
     Implements IClassFixture(Of RegistroSistemas)
 
     Private Shared Function Token() As String

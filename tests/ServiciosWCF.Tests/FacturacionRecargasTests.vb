@@ -7,7 +7,7 @@ Imports WELVAVEX.AccesoTablas
 ''' The top-up services log of WCFFacturacion, through the service as the site creates it.
 ''' Companies 23710 and 23711 are these tests' own.
 ''' </summary>
-Public Class FacturacionMas3Tests
+Public Class FacturacionRecargasTests
     Implements IClassFixture(Of RegistroFacturacion), IClassFixture(Of RegistroCatalogo)
 
     Private Shared Function Token() As String

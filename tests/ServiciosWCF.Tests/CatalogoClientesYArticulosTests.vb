@@ -8,7 +8,7 @@ Imports ServiciosWCF
 ''' More jobs of WCFCatalogo, WCFCatalogoAux and WCFCatalogoAux3, one round trip each through the services as the site
 ''' creates them, with a token from the seeded login. Companies 7030-7049 keep these rows apart.
 ''' </summary>
-Public Class CatalogoMas2Tests
+Public Class CatalogoClientesYArticulosTests
     Implements IClassFixture(Of RegistroSistemas)
 
     Private Function Token() As String

@@ -7,7 +7,7 @@ Imports ServiciosWCF
 ''' The Express service's delivery-setup jobs (delivery times, claim types, colours, sub-zones)
 ''' through WCFExpress as the site creates it. Companies 19050-19069 are these tests' own.
 ''' </summary>
-Public Class ExpressMas3Tests
+Public Class ExpressCatalogosTests
     Implements IClassFixture(Of RegistroCatalogoAux23)
 
     Private Function Token() As String

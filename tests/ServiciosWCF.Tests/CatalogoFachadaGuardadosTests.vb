@@ -8,7 +8,7 @@ Imports ServiciosWCF
 ''' Jobs of the catalogue façade (TCatalogo) and the services over it, with a token from the seeded
 ''' login. Companies 82500-82599 keep these rows apart.
 ''' </summary>
-Public Class CatalogoFachada2Tests
+Public Class CatalogoFachadaGuardadosTests
     Implements IClassFixture(Of RegistroSistemas)
 
     Private Shared Function Token() As String

@@ -7,7 +7,7 @@ Imports ServiciosWCF
 ''' More of the Express service's jobs (branches of a zone, order assignment
 ''' to drivers) through WCFExpress as the site creates it. Companies 19030-19049 are these tests' own.
 ''' </summary>
-Public Class ExpressMas2Tests
+Public Class ExpressZonaYRepartidorTests
     Implements IClassFixture(Of RegistroCatalogoAux23)
 
     Private Function Token() As String
