@@ -158,12 +158,12 @@ Public Class TMonederoTarjetaActiva
 
             x.From(New TFrom("Monedero_Tarjetas_Activas", "A", True))
             x.Where(New TField("A", "Emp_id"), , New TValue(Param.Empresa))
-            ' TipoFiltro 0 filters by identifier, 1 by a description containing Nombre; any other
+            ' TipoFiltro Codigo filters by identifier, Nombre by a description containing Nombre; any other
             ' value lists every range of the company.
-            If Param.TipoFiltro = 0 Then
+            If Param.TipoFiltro = TParam.Codigo Then
 
                 x.Where(New TField("A", "MonederoAct_id"), , New TValue(Param.Id))
-            ElseIf Param.TipoFiltro = 1 Then
+            ElseIf Param.TipoFiltro = TParam.Nombre Then
                 x.Where(New TField("A", "MonederoAct_Desc"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
 
             End If

@@ -194,17 +194,17 @@ Public Class TMotivoReclamo
             _Tabla.From(New TFrom("Motivo_Reclamo", "A", True))
 
             ' Rows are always limited to Param.Empresa. TipoFiltro adds at most one more
-            ' condition: 1 for name, 0 for code, 19 for active only. Any other value lists
+            ' condition: Nombre for name, Codigo for code, Activo for active only. Any other value lists
             ' every reason of the company.
             _Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-            If Param.TipoFiltro = 1 Then ' NOMBRE
+            If Param.TipoFiltro = TParam.Nombre Then ' NOMBRE
                 _Tabla.Where(New TField("A", "Motivo_Descripcion"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
-            ElseIf Param.TipoFiltro = 0 Then '0.CODIGO
+            ElseIf Param.TipoFiltro = TParam.Codigo Then '0.CODIGO
                 _Tabla.Where(New TField("A", "Motivo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            If Param.TipoFiltro = 19 Then 'Activos
+            If Param.TipoFiltro = TParam.Activo Then 'Activos
                 _Tabla.Where(New TField("Motivo_Activo"), OperadoresFiltros.Igual, New TValue(True))
             End If
 

@@ -219,11 +219,11 @@ Public Class TPVAlerta
             Object_Query.Selected(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre", "Nombre"))
             Object_Query.From(New WELVAVEX.AccesoDatos.TFrom("PV_Alerta", "A", True))
             Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
-            ' TipoFiltro 1 matches names containing Param.Nombre and 0 matches one alert id. Any
+            ' TipoFiltro Nombre matches names containing Param.Nombre and Codigo matches one alert id. Any
             ' other value lists every alert of the company.
-            If Param.TipoFiltro = 1 Then
+            If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
-            ElseIf Param.TipoFiltro = 0 Then
+            ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If
 
@@ -270,9 +270,9 @@ Public Class TPVAlerta
             object_query.Selected(New WELVAVEX.AccesoDatos.TField("A", "PV_Tipo_Alerta_Id", "Tipo_Alerta_Id"))
             object_query.From(New WELVAVEX.AccesoDatos.TFrom("PV_Alerta", "A", True))
             object_query.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
-            If Param.TipoFiltro = 1 Then
+            If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 object_query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
-            ElseIf Param.TipoFiltro = 0 Then
+            ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 object_query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If
             ' Results are sorted by name, which List does not do.
@@ -342,8 +342,8 @@ Public Class TPVAlerta
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
             End If
 
-            ' Only the name filter applies here; TipoFiltro 0 adds no id filter in this method.
-            If Param.TipoFiltro = 1 Then
+            ' Only the name filter applies here; TipoFiltro Codigo adds no id filter in this method.
+            If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
@@ -395,11 +395,11 @@ Public Class TPVAlerta
 
             ListSql.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
 
-            ' TipoFiltro 0 matches one article id and 1 matches names containing Param.Nombre. Any
+            ' TipoFiltro Codigo matches one article id and Nombre matches names containing Param.Nombre. Any
             ' other value adds no article filter.
-            If Param.TipoFiltro = 0 Then
+            If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 ListSql.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Articulo))
-            ElseIf Param.TipoFiltro = 1 Then
+            ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 ListSql.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 

@@ -150,7 +150,7 @@ Public Class TTipoMovimientoSucursalBodega
         End Try
     End Function
     ''' <summary>
-    ''' Lists the links of Param.Empresa. TipoFiltro 0 narrows the list to Tipo_Id = Param.Id, and
+    ''' Lists the links of Param.Empresa. TipoFiltro Codigo narrows the list to Tipo_Id = Param.Id, and
     ''' any other value returns every movement type of the company. Rows are ordered by branch, then
     ''' warehouse.
     ''' </summary>
@@ -163,7 +163,7 @@ Public Class TTipoMovimientoSucursalBodega
             Sel.Selected(New TField("A", "Usuario_Id"))
             Sel.From(New TFrom("Tipo_Mov_Sucursal_Bodega", "A", True))
             Sel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            If Param.TipoFiltro = 0 Then
+            If Param.TipoFiltro = TParam.Codigo Then
                 Sel.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Sel.OrdenBy(New TField("A", "Suc_id"))
@@ -201,7 +201,7 @@ Public Class TTipoMovimientoSucursalBodega
             Sel.Selected(New TField("A", "Bodega_Id"))
             Sel.From(New TFrom("Tipo_Mov_Sucursal_Bodega", "A", True))
             Sel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            If Param.TipoFiltro = 0 Then
+            If Param.TipoFiltro = TParam.Codigo Then
                 Sel.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Sel.OrdenBy(New TField("A", "Suc_id"))

@@ -228,11 +228,11 @@ Public Class TVideoProgramaXSucursal
             mList.Where(New TField("B", "Video_Id"), OperadoresFiltros.Igual, New TField("A", "Video_Id"))
 
 
-            ' TipoFiltro 0 filters by Param.Id and 1 by Param.Nombre with Like. Any other value
+            ' TipoFiltro Codigo filters by Param.Id and Nombre by Param.Nombre with Like. Any other value
             ' adds no filter and lists every program of the store.
-            If Param.TipoFiltro = 0 Then
+            If Param.TipoFiltro = TParam.Codigo Then
                 mList.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
-            ElseIf Param.TipoFiltro = 1 Then
+            ElseIf Param.TipoFiltro = TParam.Nombre Then
                 mList.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
             End If
 
