@@ -167,8 +167,8 @@ Public Class TClienteFrecuente
             '-----------------------------------
             ' Where Principal
             '-----------------------------------
-            Items.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Items.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Items.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Items.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             '-----------------------------------
             ' Open
@@ -216,13 +216,13 @@ Public Class TClienteFrecuente
 
             Item.From(New TFrom("Cliente_Frecuente", "A", True))
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = AccesoTablas.TParam.Id Then
-                Item.Where(New TField("A", "CF_Id"), 0, New TValue(Param.Id))
+                Item.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
 
-                Item.Where(New TField("A", "CF_Nombre"), 6, New TConjunto(Param.Nombre))
+                Item.Where(New TField("A", "CF_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Item.OrdenBy(New TField("A", "CF_Nombre"))
 
@@ -260,12 +260,12 @@ Public Class TClienteFrecuente
 
             Item.From(New TFrom("Cliente_Frecuente", "A", True))
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = AccesoTablas.TParam.Id Then
-                Item.Where(New TField("A", "CF_Id"), 0, New TValue(Param.Id))
+                Item.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
-                Item.Where(New TField("A", "CF_Nombre"), 6, New TConjunto(Param.Nombre))
+                Item.Where(New TField("A", "CF_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Item.OrdenBy(New TField("A", "CF_Nombre"))
 
@@ -308,11 +308,11 @@ Public Class TClienteFrecuente
 
             Item.From(New TFrom("Cliente_Frecuente", "A", True))
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_id))
-            Item.Where(New TField("A", "CF_Id"), 2, New TValue(0))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Item.Where(New TField("A", "CF_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            Item.Where(New TField("A", "CF_Fecha_Inicial"), 5, New TValue(Now))
-            Item.Where(New TField("A", "CF_Fecha_Final"), 4, New TValue(Now))
+            Item.Where(New TField("A", "CF_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            Item.Where(New TField("A", "CF_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
             If Item.Open Then
                 If Item.RowCount > 0 Then
@@ -353,12 +353,12 @@ Public Class TClienteFrecuente
 
             Item.From(New TFrom("Cliente", "A", True))
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = AccesoTablas.TParam.Id Then
-                Item.Where(New TField("A", "Cliente_Id"), 0, New TValue(Param.Id))
+                Item.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
-                Item.Where(New TField("A", "Cliente_Nombre"), 6, New TConjunto(Param.Nombre))
+                Item.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Item.OrdenBy(New TField("A", "Cliente_Nombre"))
 
@@ -425,9 +425,9 @@ Public Class TClienteFrecuente
                             Query.Clear()
                             Query.Selected(New TField("A", "CF_Id"))
                             Query.From(New TFrom("Cliente_Frecuente_Sucursal", "A", True))
-                            Query.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
-                            Query.Where(New TField("A", "Suc_Id"), 0, New TValue(dr("Suc_id")))
-                            Query.Where(New TField("A", "CF_Id"), 0, New TValue(Param.Id))
+                            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(dr("Suc_id")))
+                            Query.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                             If Query.Open Then
                                 If Query.RowCount > 0 Then
                                     ' Activo is the extra column added by Obtener_Niveles, and it
@@ -504,26 +504,26 @@ Public Class TClienteFrecuente
             ' Each join descends one category level and repeats the keys of the level above. jC1
             ' to jE1 are added to the query only when the configured depth reaches them.
             Dim jB1 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria_Articulo", "B1", True)
-            jB1.Where(New TField("A1", "Emp_Id"), 0, New TField("B1", "Emp_Id"))
-            jB1.Where(New TField("A1", "Categoria_Id"), 0, New TField("B1", "Categoria_Id"))
+            jB1.Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+            jB1.Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
 
             Dim jC1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria2_Articulo", "C1", True)
-            jC1.Where(New TField("C1", "Emp_Id"), 0, New TField("B1", "Emp_Id"))
-            jC1.Where(New TField("C1", "Categoria_Id"), 0, New TField("B1", "Categoria_Id"))
-            jC1.Where(New TField("C1", "SubCategoria_Id"), 0, New TField("B1", "SubCategoria_Id"))
+            jC1.Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+            jC1.Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+            jC1.Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
 
             Dim jD1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria3_Articulo", "D1", True)
-            jD1.Where(New TField("D1", "Emp_Id"), 0, New TField("C1", "Emp_Id"))
-            jD1.Where(New TField("D1", "Categoria_Id"), 0, New TField("C1", "Categoria_Id"))
-            jD1.Where(New TField("D1", "SubCategoria_Id"), 0, New TField("C1", "SubCategoria_Id"))
-            jD1.Where(New TField("D1", "SubCategoria2_Id"), 0, New TField("C1", "SubCategoria2_Id"))
+            jD1.Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+            jD1.Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+            jD1.Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+            jD1.Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
 
             Dim jE1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria4_Articulo", "E1", True)
-            jE1.Where(New TField("E1", "Emp_Id"), 0, New TField("D1", "Emp_Id"))
-            jE1.Where(New TField("E1", "Categoria_Id"), 0, New TField("D1", "Categoria_Id"))
-            jE1.Where(New TField("E1", "SubCategoria_Id"), 0, New TField("D1", "SubCategoria_Id"))
-            jE1.Where(New TField("E1", "SubCategoria2_Id"), 0, New TField("D1", "SubCategoria2_Id"))
-            jE1.Where(New TField("E1", "SubCategoria3_Id"), 0, New TField("D1", "SubCategoria3_Id"))
+            jE1.Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+            jE1.Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+            jE1.Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+            jE1.Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+            jE1.Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
 
             ' The product is joined to the deepest category level in use, matching every key down
             ' to that level. For example, with 3 levels Articulo is joined to
@@ -532,36 +532,36 @@ Public Class TClienteFrecuente
             Dim j1 As New TJoin(TTipoJoin.INNER_JOIN, "Articulo", "A", True)
             Select Case rgenerales.SubNivelesCategoria
                 Case 5
-                    j1.Where(New TField("A", "Emp_Id"), 0, New TField("E1", "Emp_Id"))
-                    j1.Where(New TField("A", "Categoria_Id"), 0, New TField("E1", "Categoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria_Id"), 0, New TField("E1", "SubCategoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria2_Id"), 0, New TField("E1", "SubCategoria2_Id"))
-                    j1.Where(New TField("A", "SubCategoria3_Id"), 0, New TField("E1", "SubCategoria3_Id"))
-                    j1.Where(New TField("A", "SubCategoria4_Id"), 0, New TField("E1", "SubCategoria4_Id"))
+                    j1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id"))
+                    j1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E1", "Categoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria2_Id"))
+                    j1.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria3_Id"))
+                    j1.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria4_Id"))
                 Case 4
-                    j1.Where(New TField("A", "Emp_Id"), 0, New TField("D1", "Emp_Id"))
-                    j1.Where(New TField("A", "Categoria_Id"), 0, New TField("D1", "Categoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria_Id"), 0, New TField("D1", "SubCategoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria2_Id"), 0, New TField("D1", "SubCategoria2_Id"))
-                    j1.Where(New TField("A", "SubCategoria3_Id"), 0, New TField("D1", "SubCategoria3_Id"))
+                    j1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+                    j1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+                    j1.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
                 Case 3
-                    j1.Where(New TField("A", "Emp_Id"), 0, New TField("C1", "Emp_Id"))
-                    j1.Where(New TField("A", "Categoria_Id"), 0, New TField("C1", "Categoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria_Id"), 0, New TField("C1", "SubCategoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria2_Id"), 0, New TField("C1", "SubCategoria2_Id"))
+                    j1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+                    j1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
                 Case 2
-                    j1.Where(New TField("A", "Emp_Id"), 0, New TField("B1", "Emp_Id"))
-                    j1.Where(New TField("A", "Categoria_Id"), 0, New TField("B1", "Categoria_Id"))
-                    j1.Where(New TField("A", "SubCategoria_Id"), 0, New TField("B1", "SubCategoria_Id"))
+                    j1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                    j1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+                    j1.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End Select
 
             ' Product ids are text, so the product filter is passed as a string set.
             If Not Param.Articulos = "Todos" Then
-                j1.Where(New TField("A", "Articulo_Id"), 7, New TConjuntoString(Param.Articulos))
+                j1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
             End If
 
             Dim JPrv2 As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_x_Proveedor", "B", True)
-            JPrv2.Where(New TField("A", "Articulo_Id"), 0, New TField("B", "Articulo_Id"))
+            JPrv2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Item.Selected(New TField("A", "Articulo_Id", "Id"))
             Item.Selected(New TField("A", "Emp_Id"))
@@ -581,10 +581,10 @@ Public Class TClienteFrecuente
             End If
             Item.From(j1)
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Not Param.Casas = "Todas" Then
-                Item.Where(New TField("A", "Casa_Id"), 7, New TConjunto(Param.Casas))
+                Item.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
 
             ' The category filter compares Consecutivo at the deepest level in use, so the values
@@ -592,20 +592,20 @@ Public Class TClienteFrecuente
             If Not Param.Categorias = "Todas" Then
                 Select Case rgenerales.SubNivelesCategoria
                     Case 5
-                        Item.Where(New TField("E1", "Consecutivo"), 7, New TConjunto(Param.Categorias))
+                        Item.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 4
-                        Item.Where(New TField("D1", "Consecutivo"), 7, New TConjunto(Param.Categorias))
+                        Item.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 3
-                        Item.Where(New TField("C1", "Consecutivo"), 7, New TConjunto(Param.Categorias))
+                        Item.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 2
-                        Item.Where(New TField("B1", "Consecutivo"), 7, New TConjunto(Param.Categorias))
+                        Item.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                 End Select
             End If
 
             If Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
                 ' The name search runs over the product name joined with its id, so it can match
                 ' on either one.
-                Item.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), 6, New TConjunto(Param.Nombre))
+                Item.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Item.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
@@ -614,16 +614,16 @@ Public Class TClienteFrecuente
             If Not Param.Proveedores = "Todos" Then
                 Item.Distinct = True
                 Item.From(JPrv2)
-                Item.Where(New TField("B", "Prov_Id"), 7, New TConjunto(Param.Proveedores))
+                Item.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
             End If
 
 
-            Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Not Param.Casas = "Todas" Then
-                Item.Where(New TField("A", "Casa_Id"), 7, New TConjunto(Param.Casas))
+                Item.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
-            Item.Where(New TField("A", "Articulo_Servicio_Externo"), 1, New TValue(1))
+            Item.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(1))
 
             If Item.Open Then
                 Me.Clear()
@@ -684,10 +684,10 @@ Public Class TClienteFrecuente
             Item.From(New TFrom("Cliente_Frecuente_Articulos", "A", True))
             Item.From(New TFrom("Articulo_Info", "B", True))
 
-            Item.Where(New TField("A", "Emp_id"), 0, New TValue(Param.Empresa))
-            Item.Where(New TField("A", "CF_id"), 0, New TValue(Param.Id))
-            Item.Where(New TField("B", "Emp_id"), 0, New TField("A", "Emp_id"))
-            Item.Where(New TField("B", "Articulo_id"), 0, New TField("A", "Articulo_id"))
+            Item.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Item.Where(New TField("A", "CF_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            Item.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Item.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
             If Item.Open Then
                 Me._Eof = (Item.RowCount <= 0)
@@ -721,9 +721,9 @@ Public Class TClienteFrecuente
             Item.Selected(New TField("CF_Tipo"))
             Item.From(New TFrom("Cliente_Frecuente_Articulos", True))
 
-            Item.Where(New TField("Emp_id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_id"), 0, New TValue(Me._Cols.CF_Id))
-            Item.Where(New TField("Articulo_id"), 0, New TValue(pArticulo_Id))
+            Item.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             If Item.Open Then
                 If Item.RowCount > 0 Then
@@ -764,9 +764,9 @@ Public Class TClienteFrecuente
                 Item.Table = "Cliente_Frecuente_Articulos"
                 Item.SetValue("CF_Tipo", New TValue(dr("Tipo")))
                 Item.SetValue("CF_Fec_Actualizacion", New TValue(Fecha_Act))
-                Item.Where(New TField("Emp_Id"), 0, New TValue(dr("EmpId")))
-                Item.Where(New TField("Articulo_Id"), 0, New TValue(dr("ArticuloId")))
-                Item.Where(New TField("CF_Id"), 0, New TValue(dr("CFId")))
+                Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(dr("EmpId")))
+                Item.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(dr("ArticuloId")))
+                Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(dr("CFId")))
 
                 If Not Item.Execute Then
                     Throw New Exception(Item.MSG_Error)
@@ -800,9 +800,9 @@ Public Class TClienteFrecuente
 
             Dim Item As New TDelete(Me._Transaccion.Conexion)
             Item.Table = "Cliente_Frecuente_Articulos"
-            Item.Where(New TField("Emp_id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_id"), 0, New TValue(Me._Cols.CF_Id))
-            Item.Where(New TField("Articulo_id"), 0, New TValue(pArticuloId))
+            Item.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
 
             If Not Item.Execute Then
                 Throw New Exception(Item.MSG_Error)
@@ -899,8 +899,8 @@ Public Class TClienteFrecuente
             '// No va incluida en el corte de marca de agua Se emplea para el asociado al cliente frecuente
             Dim Delete As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
             Delete.Table = "Cliente_Frecuente_Sucursal"
-            Delete.Where(New TField("Emp_id"), 0, New TValue(Me._Cols.Emp_Id))
-            Delete.Where(New TField("CF_id"), 0, New TValue(Me._Cols.CF_Id))
+            Delete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Delete.Where(New TField("CF_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
             If Delete.Execute Then
                 Dim Item As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
                 For Each sucId As String In pSucursales.Split(",")
@@ -946,8 +946,8 @@ Public Class TClienteFrecuente
             Item.SetValue("CF_Fecha_Inicial", New TValue(Me._Cols.Fecha_Inicial))
             Item.SetValue("CF_Fecha_Final", New TValue(Me._Cols.Fecha_Final))
             Item.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Item.Execute Then
                 Return True
@@ -971,8 +971,8 @@ Public Class TClienteFrecuente
             Dim Item As New TUpdate(Me._Transaccion.Conexion)
             Item.Table = "Cliente_Frecuente"
             Item.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Item.Execute Then
                 Return True
@@ -995,8 +995,8 @@ Public Class TClienteFrecuente
             Dim Item As New TUpdate(Me._Transaccion.Conexion)
             Item.Table = "Cliente_Frecuente_Sucursal"
             Item.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Item.Execute Then
                 Return True
@@ -1019,8 +1019,8 @@ Public Class TClienteFrecuente
             Dim Item As New TUpdate(Me._Transaccion.Conexion)
             Item.Table = "Cliente_Frecuente_Articulos"
             Item.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Item.Execute Then
                 Return True
@@ -1043,8 +1043,8 @@ Public Class TClienteFrecuente
             Dim Item As New TUpdate(Me._Transaccion.Conexion)
             Item.Table = "Cliente_Frecuente_Canje"
             Item.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_Id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Item.Execute Then
                 Return True
@@ -1089,7 +1089,7 @@ Public Class TClienteFrecuente
 
         Item.Selected(New TMax(New TField("A", "CF_id"), "Maximo"))
         Item.From(New TFrom("Cliente_Frecuente", "A", True))
-        Item.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
+        Item.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
 
         If Item.Open Then
             If IsDBNull(Item.Data.Rows(0)("Maximo")) Then
@@ -1131,22 +1131,22 @@ Public Class TClienteFrecuente
         Item.From(New TFrom("Nivel3", "D", True))
         Item.From(New TFrom("Sucursal", "E", True))
 
-        Item.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
-        Item.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-        Item.Where(New TField("B", "Nivel1_Id"), 2, New TValue(0))
-        Item.Where(New TField("C", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-        Item.Where(New TField("C", "Nivel1_Id"), 0, New TField("B", "Nivel1_Id"))
-        Item.Where(New TField("C", "Nivel2_Id"), 2, New TValue(0))
-        Item.Where(New TField("D", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-        Item.Where(New TField("D", "Nivel1_Id"), 0, New TField("C", "Nivel1_Id"))
-        Item.Where(New TField("D", "Nivel2_Id"), 0, New TField("C", "Nivel2_Id"))
-        Item.Where(New TField("D", "Nivel3_Id"), 2, New TValue(0))
-        Item.Where(New TField("E", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-        Item.Where(New TField("E", "Suc_Id"), 2, New TValue(0))
-        Item.Where(New TField("E", "Suc_CEDI"), 0, New TValue(Param.EsCedi))
-        Item.Where(New TField("E", "Nivel1_Id"), 0, New TField("D", "Nivel1_Id"))
-        Item.Where(New TField("E", "Nivel2_Id"), 0, New TField("D", "Nivel2_Id"))
-        Item.Where(New TField("E", "Nivel3_Id"), 0, New TField("D", "Nivel3_Id"))
+        Item.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+        Item.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Item.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Item.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        Item.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+        Item.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Item.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+        Item.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+        Item.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
+        Item.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Item.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+        Item.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Item.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
+        Item.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+        Item.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+        Item.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
         Item.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
         Item.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
@@ -1178,9 +1178,9 @@ Public Class TClienteFrecuente
             Query.Selected(New TField("A", "Articulo_id"))
             Query.From(New TFrom("Cliente_Frecuente_Articulos", "A", True))
 
-            Query.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmpId))
-            Query.Where(New TField("A", "CF_Id"), 0, New TValue(pCFId))
-            Query.Where(New TField("A", "Articulo_Id"), 0, New TValue(pArticuloId))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            Query.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New TValue(pCFId))
+            Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
 
             If Query.Open() Then
                 Return (Query.RowCount > 0)
@@ -1207,8 +1207,8 @@ Public Class TClienteFrecuente
             Dim E As New TQuery(Me._Transaccion.Conexion)
             E.Selected(New TField("A", "CF_Id"))
             E.From(New TFrom("Cliente_Frecuente_Sucursal", "A", True))
-            E.Where(New TField("A", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(pEmpId))
-            E.Where(New TField("A", "CF_Id"), 0, New WELVAVEX.AccesoDatos.TValue(pCFId))
+            E.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmpId))
+            E.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pCFId))
 
             If E.Open Then
                 If E.RowCount > 0 Then
@@ -1234,8 +1234,8 @@ Public Class TClienteFrecuente
             Dim Item As New TDelete(Me._Transaccion.Conexion)
             Item.Clear()
             Item.Table = "Cliente_Frecuente_Articulos"
-            Item.Where(New TField("Emp_id"), 0, New TValue(Me._Cols.Emp_Id))
-            Item.Where(New TField("CF_id"), 0, New TValue(Me._Cols.CF_Id))
+            Item.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Item.Where(New TField("CF_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CF_Id))
 
             If Not Item.Execute Then
                 Me._MsgError = Item.MSG_Error

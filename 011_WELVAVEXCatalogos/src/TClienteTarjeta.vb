@@ -68,9 +68,9 @@ Public Class TClienteTarjeta
             _Update.SetValue("Tarjeta_Codigo", New TValue(_Cols.Codigo))
             _Update.SetValue("Tarjeta_Fec_Ult_Actualizacion", New TValue(_Cols.Fec_Ult_Actualizacion))
 
-            _Update.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _Update.Where(New TField("Cliente_Id"), 0, New TValue(_Cols.Cliente_Id))
-            _Update.Where(New TField("Tarjeta_Detalle_Id"), 0, New TValue(_Cols.Tarjeta_Detalle_Id))
+            _Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Update.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
+            _Update.Where(New TField("Tarjeta_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Detalle_Id))
 
             If _Update.Execute Then
                 Return True
@@ -92,9 +92,9 @@ Public Class TClienteTarjeta
 
             _Delete.Table = "Cliente_Tarjeta"
 
-            _Delete.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _Delete.Where(New TField("Cliente_Id"), 0, New TValue(_Cols.Cliente_Id))
-            _Delete.Where(New TField("Tarjeta_Detalle_Id"), 0, New TValue(_Cols.Tarjeta_Detalle_Id))
+            _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Delete.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
+            _Delete.Where(New TField("Tarjeta_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Detalle_Id))
 
             If _Delete.Execute Then
                 Return True
@@ -126,9 +126,9 @@ Public Class TClienteTarjeta
 
             _Query.From(New TFrom("Cliente_Tarjeta", "A", True))
 
-            _Query.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _Query.Where(New TField("A", "Cliente_Id"), 0, New TValue(_Cols.Cliente_Id))
-            _Query.Where(New TField("A", "Tarjeta_Detalle_Id"), 0, New TValue(_Cols.Tarjeta_Detalle_Id))
+            _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
+            _Query.Where(New TField("A", "Tarjeta_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Detalle_Id))
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then
@@ -163,8 +163,8 @@ Public Class TClienteTarjeta
             oCase.AddWhen(New TValue(""), New TValue("Indefinido"))
 
             Dim oJoin As New TJoin(TTipoJoin.Inner, "Tarjeta", "B", True)
-            oJoin.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            oJoin.Where(New TField("B", "Tarjeta_Id"), 0, New TField("A", "Tarjeta_Id"))
+            oJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oJoin.Where(New TField("B", "Tarjeta_Id"), OperadoresFiltros.Igual, New TField("A", "Tarjeta_Id"))
 
 
             ' Campos a Extraer del Select
@@ -181,8 +181,8 @@ Public Class TClienteTarjeta
             _Query.From(oJoin)
 
             ' Filtros de Busqueda
-            _Query.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
-            _Query.Where(New TField("A", "Cliente_Id"), 0, New TValue(Param.Cliente))
+            _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
 
             If _Query.Open Then
                 _Eof = _Query.RowCount <= 0
@@ -211,8 +211,8 @@ Public Class TClienteTarjeta
             oCase.AddWhen(New TValue(""), New TValue("Indefinido"))
 
             Dim oJoin As New TJoin(TTipoJoin.Inner, "Tarjeta", "B", True)
-            oJoin.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            oJoin.Where(New TField("B", "Tarjeta_Id"), 0, New TField("A", "Tarjeta_Id"))
+            oJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oJoin.Where(New TField("B", "Tarjeta_Id"), OperadoresFiltros.Igual, New TField("A", "Tarjeta_Id"))
 
 
             ' Campos a Extraer del Select
@@ -229,8 +229,8 @@ Public Class TClienteTarjeta
             _Query.From(oJoin)
 
             ' Filtros de Busqueda
-            _Query.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
-            _Query.Where(New TField("A", "Cliente_Id"), 0, New TValue(Param.Cliente))
+            _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
 
             If _Query.Open Then
                 oLista = (From A In _Query.Data.Rows.Cast(Of Object)
@@ -309,8 +309,8 @@ Public Class TClienteTarjeta
         Dim _Query As New TQuery(_Transaccion.Conexion)
         _Query.Selected(New TMax(New TField("A", "Tarjeta_Detalle_Id"), "Maximo"))
         _Query.From(New TFrom("Cliente_Tarjeta", "A", True))
-        _Query.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-        _Query.Where(New TField("A", "Cliente_Id"), 0, New TValue(_Cols.Cliente_Id))
+        _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        _Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
         If _Query.Open Then
             If IsDBNull(_Query.Data.Rows(0)("Maximo")) Then
                 Return 1
@@ -326,10 +326,10 @@ Public Class TClienteTarjeta
             Dim _Query As New TQuery(_Transaccion.Conexion)
             _Query.Selected(New TField("Tarjeta_Detalle_Id"))
             _Query.From(New TFrom("Cliente_Tarjeta", True))
-            _Query.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _Query.Where(New TField("Cliente_Id"), 0, New TValue(_Cols.Cliente_Id))
-            _Query.Where(New TField("Tarjeta_Id"), 0, New TValue(_Cols.Tarjeta_Id))
-            _Query.Where(New TField("Tarjeta_Numero"), 0, New TValue(_Cols.Numero))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Query.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
+            _Query.Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Id))
+            _Query.Where(New TField("Tarjeta_Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then
@@ -365,10 +365,10 @@ Public Class TClienteTarjeta
 
                 _Delete.Table = "Cliente_Tarjeta"
 
-                _Delete.Where(New TField("Emp_Id"), 0, New TValue(rowTarjeta("Emp_Id")))
-                _Delete.Where(New TField("Cliente_Id"), 0, New TValue(rowTarjeta("Cliente_Id")))
-                _Delete.Where(New TField("Tarjeta_Id"), 0, New TValue(rowTarjeta("Tarjeta_Id")))
-                _Delete.Where(New TField("Tarjeta_Numero"), 0, New TValue(rowTarjeta("Tarjeta_Numero")))
+                _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(rowTarjeta("Emp_Id")))
+                _Delete.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(rowTarjeta("Cliente_Id")))
+                _Delete.Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(rowTarjeta("Tarjeta_Id")))
+                _Delete.Where(New TField("Tarjeta_Numero"), OperadoresFiltros.Igual, New TValue(rowTarjeta("Tarjeta_Numero")))
 
                 If _Delete.Execute Then
                     _Delete.Clear()

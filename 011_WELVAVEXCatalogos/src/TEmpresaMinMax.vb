@@ -59,10 +59,10 @@ Public Class TEmpresaMinMax
             MyUp.SetValue("Maximo", New TValue(_Cols.Maximo))
             MyUp.SetValue("EMM_Fec_Actualizacion", New TValue(Now))
 
-            MyUp.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            MyUp.Where(New TField("PV_Min"), 0, New TValue(_Cols.PV_Min))
-            MyUp.Where(New TField("PV_Max"), 0, New TValue(_Cols.PV_Max))
-            MyUp.Where(New TField("Rotacion_Dias"), 0, New TValue(_Cols.Rotacion_Dias))
+            MyUp.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MyUp.Where(New TField("PV_Min"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Min))
+            MyUp.Where(New TField("PV_Max"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Max))
+            MyUp.Where(New TField("Rotacion_Dias"), OperadoresFiltros.Igual, New TValue(_Cols.Rotacion_Dias))
 
             If MyUp.Execute() Then
                 Return True
@@ -86,10 +86,10 @@ Public Class TEmpresaMinMax
         Try
             Dim MyDel As New TDelete(_Transaccion.Conexion)
             MyDel.Table = "Empresa_Min_Max"
-            MyDel.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            MyDel.Where(New TField("PV_Min"), 0, New TValue(_Cols.PV_Min))
-            MyDel.Where(New TField("PV_Max"), 0, New TValue(_Cols.PV_Max))
-            MyDel.Where(New TField("Rotacion_Dias"), 0, New TValue(_Cols.Rotacion_Dias))
+            MyDel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MyDel.Where(New TField("PV_Min"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Min))
+            MyDel.Where(New TField("PV_Max"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Max))
+            MyDel.Where(New TField("Rotacion_Dias"), OperadoresFiltros.Igual, New TValue(_Cols.Rotacion_Dias))
             If MyDel.Execute() Then
                 Return True
             Else
@@ -118,10 +118,10 @@ Public Class TEmpresaMinMax
             MyQry.Selected(New TField("A", "Minimo"))
             MyQry.Selected(New TField("A", "Maximo"))
             MyQry.From(New TFrom("Empresa_Min_Max", "A"))
-            MyQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            MyQry.Where(New TField("A", "PV_Min"), 0, New TValue(_Cols.PV_Min))
-            MyQry.Where(New TField("A", "PV_Max"), 0, New TValue(_Cols.PV_Max))
-            MyQry.Where(New TField("Rotacion_Dias"), 0, New TValue(_Cols.Rotacion_Dias))
+            MyQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MyQry.Where(New TField("A", "PV_Min"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Min))
+            MyQry.Where(New TField("A", "PV_Max"), OperadoresFiltros.Igual, New TValue(_Cols.PV_Max))
+            MyQry.Where(New TField("Rotacion_Dias"), OperadoresFiltros.Igual, New TValue(_Cols.Rotacion_Dias))
 
             If MyQry.Open Then
                 If MyQry.RowCount > 0 Then
@@ -165,7 +165,7 @@ Public Class TEmpresaMinMax
             MyQry.Selected(New TField("A", "Minimo", "Mínimo"))
             MyQry.Selected(New TField("A", "Maximo", "Máximo"))
             MyQry.From(New TFrom("Empresa_Min_Max", "A"))
-            MyQry.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            MyQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If MyQry.Open Then
                 ' Returns True even with no rows; check _Eof to tell an empty result apart.
@@ -204,7 +204,7 @@ Public Class TEmpresaMinMax
             MyQry.Selected(New TField("A", "Minimo", "Mínimo"))
             MyQry.Selected(New TField("A", "Maximo", "Máximo"))
             MyQry.From(New TFrom("Empresa_Min_Max", "A"))
-            MyQry.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            MyQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If MyQry.Open Then
                 Resultado = (From A In MyQry.Data.Rows
@@ -229,7 +229,7 @@ Public Class TEmpresaMinMax
     Private Function RemoveEmpresa() As Boolean
         Dim MyDel As New TDelete(_Transaccion.Conexion)
         MyDel.Table = "Empresa_Min_Max"
-        MyDel.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
+        MyDel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If MyDel.Execute() Then Return True
         Save_Msg(Me, MyDel.MSG_Error, "SalvarRangos")
         _MsgError = MyDel.MSG_Error

@@ -262,9 +262,9 @@ Public Class TFormat_Ticket_Encabezado
             Rg.Selected(New TField("A", "Formato_Id", "Id"))
             Rg.From(New TFrom("Pv_Format_Ticket_Encabezado", "A", True))
             If Param.TipoFiltro = TParam.Identificador Then
-                Rg.Where(New TField("A", "Formato_Id"), 0, New TValue(Param.Id))
+                Rg.Where(New TField("A", "Formato_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Rg.Where(New TField("A", "Formato_Nombre"), 6, New TConjunto(Param.Nombre))
+                Rg.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Rg.Open Then
                 _Eof = Rg.RowCount <= 0
@@ -299,9 +299,9 @@ Public Class TFormat_Ticket_Encabezado
             RG.Selected(New TField("A", "Formato_Id", "Id"))
             RG.From(New TFrom("Pv_Format_Ticket_Encabezado", "A", True))
             If Param.TipoFiltro = TParam.Identificador Then
-                RG.Where(New TField("A", "Formato_Id"), 0, New TValue(Param.Id))
+                RG.Where(New TField("A", "Formato_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                RG.Where(New TField("A", "Formato_Nombre"), 6, New TConjunto(Param.Nombre))
+                RG.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If RG.Open Then
                 DatoFin = (From A In RG.Data.Rows Select New TRegFormat_Ticket_Encabezado With {.Formato_Nombre = A("Nombre"), .Formato_Id = A("Id")}).ToList

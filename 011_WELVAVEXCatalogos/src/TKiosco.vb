@@ -80,7 +80,7 @@ Public Class TKiosco
             L_Update.SetValue("Kiosco_Nombre", New TValue(_Cols.Nombre))
             L_Update.SetValue("Kiosco_Fecha_Ult_Actualizacion", New TValue(Now()))
 
-            L_Update.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Update.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
 
             If L_Update.Execute Then
@@ -104,7 +104,7 @@ Public Class TKiosco
             ' nothing. ListKey then reports "No hay datos" just as for an unknown id.
             Dim L_Join_Tipo As New TJoin(TTipoJoin.Inner, "Kiosco_Tipo", "KT", True)
 
-            L_Join_Tipo.Where(New TField("KT", "Kiosco_Tipo_Id"), 0, New TField("K", "Kiosco_Tipo_Id"))
+            L_Join_Tipo.Where(New TField("KT", "Kiosco_Tipo_Id"), OperadoresFiltros.Igual, New TField("K", "Kiosco_Tipo_Id"))
 
             L_Query.Selected(New TField("K", "Kiosco_Id"))
             L_Query.Selected(New TField("K", "Kiosco_Nombre"))
@@ -113,7 +113,7 @@ Public Class TKiosco
             L_Query.From(New TFrom("Kiosco", "K", True))
             L_Query.From(L_Join_Tipo)
 
-            L_Query.Where(New TField("K", "Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Query.Where(New TField("K", "Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Query.Open Then
                 If L_Query.RowCount > 0 Then
@@ -261,7 +261,7 @@ Public Class TKiosco
 
             L_Delete.Table = "Kiosco"
 
-            L_Delete.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Delete.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Delete.Execute Then
                 Return True
@@ -283,7 +283,7 @@ Public Class TKiosco
 
             L_Delete.Table = "Parametro_Kiosco"
 
-            L_Delete.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Delete.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Delete.Execute Then
                 Return True
@@ -305,7 +305,7 @@ Public Class TKiosco
 
             L_Delete.Table = "Kiosco_Imagenes"
 
-            L_Delete.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Delete.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Delete.Execute Then
                 Return True
@@ -327,7 +327,7 @@ Public Class TKiosco
 
             L_Delete.Table = "Kiosco_Video_FS"
 
-            L_Delete.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Delete.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Delete.Execute Then
                 Return True
@@ -349,7 +349,7 @@ Public Class TKiosco
 
             L_Delete.Table = "Kiosco_x_Sucursal"
 
-            L_Delete.Where(New TField("Kiosco_Id"), 0, New TValue(_Cols.Id))
+            L_Delete.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If L_Delete.Execute Then
                 Return True

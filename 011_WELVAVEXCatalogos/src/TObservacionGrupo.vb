@@ -59,8 +59,8 @@ Public Class TObservacionGrupo
             _SQL.SetValue("GrupoObs_Preventa", New TValue(_Cols.Preventa))
             _SQL.SetValue("GrupoObs_Tipo", New TValue(_Cols.Tipo))
             _SQL.SetValue("GrupoObs_Fec_Actualizacion", New TValue(Now))
-            _SQL.Where(new TField("Emp_Id"), 0, new TValue(_Cols.Emp_Id))
-            _SQL.Where(new TField("GrupoObs_Id"), 0, new TValue(_Cols.GrupoObs_Id))
+            _SQL.Where(new TField("Emp_Id"), OperadoresFiltros.Igual, new TValue(_Cols.Emp_Id))
+            _SQL.Where(new TField("GrupoObs_Id"), OperadoresFiltros.Igual, new TValue(_Cols.GrupoObs_Id))
             If _SQL.Execute Then
                 Return True
             Else
@@ -92,8 +92,8 @@ Public Class TObservacionGrupo
                 If ListKey() Then
                     Dim _SQL As New TDelete(_Transaccion.Conexion)
                     _SQL.Table = "Factura_Observacion_Grupo"
-                    _SQL.Where(new TField("Emp_Id"), 0, new TValue(_Cols.Emp_Id))
-                    _SQL.Where(new TField("GrupoObs_Id"), 0, new TValue(_Cols.GrupoObs_Id))
+                    _SQL.Where(new TField("Emp_Id"), OperadoresFiltros.Igual, new TValue(_Cols.Emp_Id))
+                    _SQL.Where(new TField("GrupoObs_Id"), OperadoresFiltros.Igual, new TValue(_Cols.GrupoObs_Id))
                     If _SQL.Execute Then
                         Dim _Bit As New TBitTablaBorrar(_Transaccion.Conexion)
                         _Bit.Col.Tabla_Nombre = "Factura_Observacion_Grupo"
@@ -137,8 +137,8 @@ Public Class TObservacionGrupo
             _SQL.Selected(new TField("A", "GrupoObs_Fec_Actualizacion"))
             _SQL.Selected(new TField("A", "Consecutivo"))
             _SQL.From(new TFrom("Factura_Observacion_Grupo", "A", True))
-            _SQL.Where(new TField("A", "Emp_Id"), 0, new TValue(_Cols.Emp_Id))
-            _SQL.Where(new TField("A", "GrupoObs_Id"), 0, new TValue(_Cols.GrupoObs_Id))
+            _SQL.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(_Cols.Emp_Id))
+            _SQL.Where(new TField("A", "GrupoObs_Id"), OperadoresFiltros.Igual, new TValue(_Cols.GrupoObs_Id))
             If _SQL.Open Then
                 If _SQL.RowCount > 0 Then
                     _Eof = False
@@ -170,12 +170,12 @@ Public Class TObservacionGrupo
             _SQL.Selected(new TField("A", "GrupoObs_Preventa", "Preventa"))
             _SQL.Selected(new TField("A", "GrupoObs_Tipo", "Tipo"))
             _SQL.From(new TFrom("Factura_Observacion_Grupo", "A", True))
-            _SQL.Where(New TField("A", "Emp_Id"), 0, new TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(Param.Empresa))
             ' Any other TipoFiltro lists every group of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(new TField("A", "GrupoObs_Nombre"), 6, New TConjunto(Param.Nombre))
+                _SQL.Where(new TField("A", "GrupoObs_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
-                _SQL.Where(new TField("A", "GrupoObs_Id"), 0, new TValue(Param.Id))
+                _SQL.Where(new TField("A", "GrupoObs_Id"), OperadoresFiltros.Igual, new TValue(Param.Id))
             End If
             If _SQL.Open Then
                 _Eof = _SQL.RowCount <= 0
@@ -205,13 +205,13 @@ Public Class TObservacionGrupo
             _SQL.Selected(New TField("A", "GrupoObs_Preventa", "Preventa"))
             _SQL.Selected(New TField("A", "GrupoObs_Tipo", "Tipo"))
             _SQL.From(New TFrom("Factura_Observacion_Grupo", "A", True))
-            _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(New TField("A", "GrupoObs_Nombre"), 6, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "GrupoObs_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
-                _SQL.Where(New TField("A", "GrupoObs_Id"), 0, New TValue(Param.Id))
+                _SQL.Where(New TField("A", "GrupoObs_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Estado Then
-                _SQL.Where(New TField("A", "GrupoObs_Tipo"), 0, New TValue(Param.Estado))
+                _SQL.Where(New TField("A", "GrupoObs_Tipo"), OperadoresFiltros.Igual, New TValue(Param.Estado))
             End If
             If _SQL.Open Then
                 ' Only id, name, pre-sale flag and type are copied; Emp_Id and Consecutivo are not
@@ -258,7 +258,7 @@ Public Class TObservacionGrupo
         Dim _SQL As New TQuery(_Transaccion.Conexion)
         _SQL.Selected(New TMax(New TField("A", "GrupoObs_Id"), "Maximo"))
         _SQL.From(New TFrom("Factura_Observacion_Grupo", "A", True))
-        _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
+        _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If _SQL.Open Then
             If IsDBNull(_SQL.Data.Rows(0).Item("Maximo")) Then
                 Return 1
@@ -278,8 +278,8 @@ Public Class TObservacionGrupo
             Dim _Select As New TQuery(_Transaccion.Conexion)
             _Select.Selected(new TField("A", "GrupoObs_Id", "GrupoObsId"))
             _Select.From(New TFrom("Cliente_Tipo_Observacion", "A", True))
-            _Select.Where(new TField("A", "Emp_Id"), 0, new TValue(_Cols.Emp_Id))
-            _Select.Where(new TField("A", "GrupoObs_Id"), 0, new TValue(_Cols.GrupoObs_Id))
+            _Select.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(_Cols.Emp_Id))
+            _Select.Where(new TField("A", "GrupoObs_Id"), OperadoresFiltros.Igual, new TValue(_Cols.GrupoObs_Id))
             If _Select.Open Then
                 If _Select.RowCount > 0 Then Return True Else Return False
             Else

@@ -89,9 +89,9 @@ Public Class TSucursalResolucion
 
             SQL1.Selected(New TField("Resolucion_Estado"))
             SQL1.From(New TFrom("Sucursal_Resolucion", True))
-            SQL1.Where(New TField("Emp_id"), 0, New TValue(_Cols.Emp_Id))
-            SQL1.Where(New TField("Suc_id"), 0, New TValue(_Cols.Suc_Id))
-            SQL1.Where(New TField("Detalle_id"), 0, New TValue(_Cols.Detalle_Id))
+            SQL1.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL1.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL1.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
             If SQL1.Open Then
 
@@ -103,9 +103,9 @@ Public Class TSucursalResolucion
                     If SQL1.Data.Rows(0).Item("Resolucion_Estado").ToString.ToUpper = "PE" Then
                         SQL2 = New TDelete(_Transaccion.Conexion)
                         SQL2.Table = "Sucursal_Resolucion"
-                        SQL2.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                        SQL2.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                        SQL2.Where(New TField("Detalle_Id"), 0, New TValue(_Cols.Detalle_Id))
+                        SQL2.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        SQL2.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                        SQL2.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
                         If Not SQL2.Execute Then
                             Throw New Exception(SQL2.MSG_Error)
@@ -116,9 +116,9 @@ Public Class TSucursalResolucion
 
                         SQL3.Table = "Sucursal_Resolucion"
                         SQL3.SetValue("Resolucion_Estado", New TValue("IN"))
-                        SQL3.Where(New TField("Emp_id"), 0, New TValue(_Cols.Emp_Id))
-                        SQL3.Where(New TField("Suc_id"), 0, New TValue(_Cols.Suc_Id))
-                        SQL3.Where(New TField("Detalle_id"), 0, New TValue(_Cols.Detalle_Id))
+                        SQL3.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        SQL3.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                        SQL3.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
                         If Not SQL3.Execute Then
                             Throw New Exception(SQL3.MSG_Error)
@@ -165,9 +165,9 @@ Public Class TSucursalResolucion
             SQL.SetValue("Resolucion_Punto_Emision", New TValue(_Cols.Resolucion_Punto_Emision))
             SQL.SetValue("Fec_Ult_Actualizacion", New TField("GETDATE()"))
 
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("Detalle_Id"), 0, New TValue(_Cols.Detalle_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
             If SQL.Execute Then
                 Return True
@@ -205,9 +205,9 @@ Public Class TSucursalResolucion
 
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
 
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("Detalle_Id"), 0, New TValue(_Cols.Detalle_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
             If SQL.Open Then
 
@@ -268,8 +268,8 @@ Public Class TSucursalResolucion
 
             ' Every authorization of the branch, across all subdocuments. Empty results and
             ' query errors both return Nothing.
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
             If SQL.Open Then
 
@@ -333,10 +333,10 @@ Public Class TSucursalResolucion
 
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
 
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Serie_Id"), 0, New TValue(_Cols.Serie_Id))
-            SQL.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Serie_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Serie_Id))
+            SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
 
             If SQL.Open Then
 
@@ -393,10 +393,10 @@ Public Class TSucursalResolucion
 
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
 
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("A", "Serie_Id"), 1, New TValue(_Cols.Serie_Id))
-            SQL.Where(New TField("A", "Resolucion_Tipo_Comprobante_FE"), 0, New TValue(_Cols.Resolucion_Tipo_Comprobante_FE))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("A", "Serie_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Serie_Id))
+            SQL.Where(New TField("A", "Resolucion_Tipo_Comprobante_FE"), OperadoresFiltros.Igual, New TValue(_Cols.Resolucion_Tipo_Comprobante_FE))
 
 
             If SQL.Open Then
@@ -437,9 +437,9 @@ Public Class TSucursalResolucion
             ' Not filtered by Suc_Id: a series used for this subdocument in any branch of the
             ' company counts. A query error also returns False, so only _MsgError tells the
             ' two apart.
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Serie_Id"), 0, New TValue(_Cols.Serie_Id))
-            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Serie_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Serie_Id))
+            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
 
 
             If SQL.Open Then
@@ -466,10 +466,10 @@ Public Class TSucursalResolucion
             SQL.Selected(New TField("A", "Resolucion_Tipo_Comprobante_FE"))
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
 
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("A", "Serie_Id"), 1, New TValue(_Cols.Serie_Id))
-            SQL.Where(New TField("A", "Resolucion_Tipo_Comprobante_FE"), 0, New TValue(_Cols.Resolucion_Tipo_Comprobante_FE))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("A", "Serie_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Serie_Id))
+            SQL.Where(New TField("A", "Resolucion_Tipo_Comprobante_FE"), OperadoresFiltros.Igual, New TValue(_Cols.Resolucion_Tipo_Comprobante_FE))
 
 
             If SQL.Open Then
@@ -500,10 +500,10 @@ Public Class TSucursalResolucion
 
             SQL1.Selected(New TField("Resolucion_Estado"))
             SQL1.From(New TFrom("Sucursal_Resolucion", True))
-            SQL1.Where(New TField("Emp_id"), 0, New TValue(_Cols.Emp_Id))
-            SQL1.Where(New TField("Suc_id"), 0, New TValue(_Cols.Suc_Id))
-            SQL1.Where(New TField("SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL1.Where(New TField("Detalle_id"), 0, New TValue(_Cols.Detalle_Id))
+            SQL1.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL1.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL1.Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL1.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
             If SQL1.Open Then
 
@@ -517,10 +517,10 @@ Public Class TSucursalResolucion
 
                         SQL2.Table = "Sucursal_Resolucion"
                         SQL2.SetValue("Resolucion_Estado", New TValue(_Cols.Resolucion_Estado))
-                        SQL2.Where(New TField("Emp_id"), 0, New TValue(_Cols.Emp_Id))
-                        SQL2.Where(New TField("Suc_id"), 0, New TValue(_Cols.Suc_Id))
-                        SQL2.Where(New TField("SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-                        SQL2.Where(New TField("Detalle_id"), 0, New TValue(_Cols.Detalle_Id))
+                        SQL2.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        SQL2.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                        SQL2.Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+                        SQL2.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle_Id))
 
                         If Not SQL2.Execute Then
                             Throw New Exception(SQL2.MSG_Error)
@@ -574,10 +574,10 @@ Public Class TSucursalResolucion
 
             SQL.From(New TFrom("Sucursal_Resolucion", "B", True))
 
-            SQL.Where(New TField("B", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("B", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("B", "SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("B", "Resolucion_Estado"), 0, New TValue("AC"))
+            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("B", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("B", "Resolucion_Estado"), OperadoresFiltros.Igual, New TValue("AC"))
 
 
             If SQL.Open Then
@@ -637,10 +637,10 @@ Public Class TSucursalResolucion
 
             SQL.From(New TFrom("Sucursal_Resolucion", "B", True))
 
-            SQL.Where(New TField("B", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("B", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("B", "SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("B", "Resolucion_Estado"), 0, New TValue("PE"))
+            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("B", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("B", "Resolucion_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
             ' Both dates are turned into yyyy-MM-dd text, which sorts the same as the dates.
             ' The strict comparison drops a pending range that expires today.
             SQL.Where(New TDateTOString(New TField("B", "Resolucion_Fec_Vencimiento"), FormatoFechas.yyyyMMdd_Guion, ""),
@@ -694,10 +694,10 @@ Public Class TSucursalResolucion
             ' the server's GETDATE().
             SQL.SetValue("Resolucion_Estado", New TValue("IN"))
             SQL.SetValue("Fec_Ult_Actualizacion", New TValue(Now()))
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("Resolucion_Estado"), 0, New TValue("AC"))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("Resolucion_Estado"), OperadoresFiltros.Igual, New TValue("AC"))
 
             If Not SQL.Execute Then
                 Throw New Exception(SQL.MSG_Error)
@@ -713,11 +713,11 @@ Public Class TSucursalResolucion
             SQL.Table = "Sucursal_Resolucion"
             SQL.SetValue("Resolucion_Estado", New TValue("AC"))
             SQL.SetValue("Fec_Ult_Actualizacion", New TValue(Now()))
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("Detalle_id"), 0, New TValue(pDetalle_id))
-            SQL.Where(New TField("Resolucion_Estado"), 0, New TValue("PE"))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(pDetalle_id))
+            SQL.Where(New TField("Resolucion_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
 
             If Not SQL.Execute Then
                 Throw New Exception(SQL.MSG_Error)
@@ -746,10 +746,10 @@ Public Class TSucursalResolucion
             SQL.Table = "Sucursal_Resolucion"
             SQL.SetValue("Resolucion_Estado", New TValue("IN"))
             SQL.SetValue("Fec_Ult_Actualizacion", New TValue(Now()))
-            SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("Resolucion_Estado"), 7, New TConjunto(estado))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("Resolucion_Estado"), OperadoresFiltros.En, New TConjunto(estado))
             ' The strict comparison on day text leaves a range that expires today untouched.
             ' It expires from the next day on. Rows already IN also match, which only
             ' refreshes their Fec_Ult_Actualizacion.
@@ -779,8 +779,8 @@ Public Class TSucursalResolucion
 
             SQL.Selected(New TMax(New TField("A", "Detalle_Id"), "Maximo"))
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
             If SQL.Open Then
                 If IsDBNull(SQL.Data.Rows(0).Item("Maximo")) Then
@@ -822,11 +822,11 @@ Public Class TSucursalResolucion
             ' query fails, so callers must tell -1 apart from 0.
             SQL.Selected(New TCount(New TField("A", "Resolucion_Id"), "Maximo"))
             SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), 0, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-            SQL.Where(New TField("A", "Serie_Id"), 0, New TValue(_Cols.Serie_Id))
-            SQL.Where(New TField("A", "Resolucion_Id"), 0, New TField(Condicion))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SQL.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
+            SQL.Where(New TField("A", "Serie_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Serie_Id))
+            SQL.Where(New TField("A", "Resolucion_Id"), OperadoresFiltros.Igual, New TField(Condicion))
 
             If SQL.Open Then
                 Return SQL.Data.Rows(0).Item("Maximo")
@@ -920,8 +920,8 @@ Public Class TSucursalResolucion
 
         SQL.Selected(New TMax(New TField("A", "Detalle_Id"), "Maximo"))
         SQL.From(New TFrom("Sucursal_Resolucion", "A", True))
-        SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-        SQL.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+        SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        SQL.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
 
         If SQL.Open Then

@@ -57,8 +57,8 @@ Public Class TTransporte
 
             ' Both company and number are matched, so only that one carrier is renamed. The key
             ' itself is never changed.
-            Sql.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Sql.Where(New TField("Transporte_Id"), 0, New TValue(Me._Cols.Transporte_Id))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Sql.Where(New TField("Transporte_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Transporte_Id))
 
             If Sql.Execute() Then
                 Return True
@@ -78,8 +78,8 @@ Public Class TTransporte
         Try
             Dim Sql As New TDelete(Me._Transaccion.Conexion)
             Sql.Table = "Transporte"
-            Sql.Where(New TField("Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Sql.Where(New TField("Transporte_Id"), 0, New TValue(Me._Cols.Transporte_Id))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Sql.Where(New TField("Transporte_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Transporte_Id))
 
             If Sql.Execute() Then
                 Return True
@@ -103,8 +103,8 @@ Public Class TTransporte
             Sql.Selected(New TField("A", "Transporte_Id"))
             Sql.Selected(New TField("A", "Transporte_Nombre"))
             Sql.From(New TFrom("Transporte", "A", True))
-            Sql.Where(New TField("A", "Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
-            Sql.Where(New TField("A", "Transporte_Id"), 0, New TValue(Me._Cols.Transporte_Id))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Sql.Where(New TField("A", "Transporte_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Transporte_Id))
 
             If Sql.Open() Then
 
@@ -143,12 +143,12 @@ Public Class TTransporte
             Sql.Selected(New TField("A", "Transporte_Nombre", "Nombre"))
             Sql.From(New TFrom("Transporte", "A", True))
 
-            Sql.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any other filter type lists every carrier of the company.
             If Param.TipoFiltro = TParam.Id Then
-                Sql.Where(New TField("A", "Transporte_Id"), 0, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Transporte_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Transporte_Nombre"), 6, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Transporte_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.ASC)
@@ -187,11 +187,11 @@ Public Class TTransporte
             Sql.Selected(New TField("A", "Transporte_Nombre", "Nombre"))
             Sql.From(New TFrom("Transporte", "A", True))
 
-            Sql.Where(New TField("A", "Emp_Id"), 0, New TValue(Param.Empresa))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Sql.Where(New TField("A", "Transporte_Id"), 0, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Transporte_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Transporte_Nombre"), 6, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Transporte_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.ASC)
@@ -240,7 +240,7 @@ Public Class TTransporte
         Dim Sql As New TQuery(Me._Transaccion.Conexion)
         Sql.Selected(New TMax(New TField("A", "Transporte_Id"), "Maximo"))
         Sql.From(New TFrom("Transporte", "A", True))
-        Sql.Where(New TField("A", "Emp_Id"), 0, New TValue(Me._Cols.Emp_Id))
+        Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
 
         If Sql.Open() Then
             ' MAX over no matching rows yields one row holding NULL, so that case is checked
