@@ -248,7 +248,7 @@ Public Class TPVTipoAlerta
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Q1.Where(New TField("A", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            Q1.OrdenBy(New TField("A", "PV_Tipo_Alerta_Nombre"), 0)
+            Q1.OrdenBy(New TField("A", "PV_Tipo_Alerta_Nombre"), TipoOrden.Ninguno)
 
             If Q1.Open Then
                 qResult = (From A In Q1.Data.Rows
@@ -284,7 +284,7 @@ Public Class TPVTipoAlerta
             Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
             Q1.Where(New TField("PV_Tipo_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
 
-            Q1.OrdenBy(New TField("A", "PV_Tipo_Alerta_Nombre"), 0)
+            Q1.OrdenBy(New TField("A", "PV_Tipo_Alerta_Nombre"), TipoOrden.Ninguno)
 
             If Q1.Open Then
                 If Q1.RowCount > 0 Then
