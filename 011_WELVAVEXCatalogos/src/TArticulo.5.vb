@@ -283,7 +283,7 @@ Partial Public Class TArticulo
             End If
 
             If Qy.Open Then
-                _Eof = CBool(Qy.RowCount <= 0)
+                _Eof = Qy.RowCount <= 0
                 Clear()
                 _Data.Tables.Add(Qy.Data)
                 _MsgError = ""

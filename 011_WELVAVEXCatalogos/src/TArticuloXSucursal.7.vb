@@ -165,7 +165,7 @@ Partial Public Class TArticuloXSucursal
 
                 ' Each row is added to RBitacora.Detail, so the batch entry written after the
                 ' loop covers every row.
-                If Not Agregar_Detalle_Bitacora(CType(fReg, DataRow), RBitacora) Then Throw New Exception(_MsgError)
+                If Not Agregar_Detalle_Bitacora(fReg, RBitacora) Then Throw New Exception(_MsgError)
 
             Next
 

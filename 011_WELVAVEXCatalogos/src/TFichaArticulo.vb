@@ -185,7 +185,7 @@ Public Class TFichaArticulo
                 .SubCategoria4_Id = CInt(pDr.Item("SubCategoria4_Id")) '8
                 .Depto_Id = CInt(pDr.Item("Depto_Id")) '9
                 .Marca_Id = CInt(pDr.Item("Marca_Id")) '10
-                .Nauca_Id = CStr(1) '11
+                .Nauca_Id = "1" '11
                 .Unidad_Id = 1 '12
                 .Nombre = CStr(pDr.Item("Articulo_Nombre")) '13
                 .Nombre_Corto = "" '14

@@ -232,7 +232,7 @@ Public Class TSincroniza_Tablas
 
 
                 ' Nombre and Fecha are the aliases given in the select above.
-                Lst = (From A In DirectCast(Instruccion.Data, DataTable).Rows
+                Lst = (From A In Instruccion.Data.Rows
                        Select New TRegSincroniza_Tablas With {
                            .Nombre = A("Nombre"),
                            .Fecha_Sincronizar = A("Fecha")
@@ -322,7 +322,7 @@ Public Class TSincroniza_Tablas
     ''' </summary>
     Protected Overrides Sub Record_Load()
         Me._Cols.Initialize()
-        With DirectCast(Me._Data.Tables(0).Rows(0), DataRow)
+        With Me._Data.Tables(0).Rows(0)
             Me._Cols.Nombre = .Item("Tabla_Nombre")
             Me._Cols.Orden = .Item("Tabla_Orden")
             Me._Cols.Filtros = .Item("Tabla_Filtros")

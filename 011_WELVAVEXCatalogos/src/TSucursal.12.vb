@@ -288,7 +288,7 @@ Partial Public Class TSucursal
             Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             'Lista Unicamente Sucursales Marcadas como Cedis
-            Q.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(CInt(1)))
+            Q.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
 
 
             ' When Activo is false, no filter is applied and both active and inactive branches are
