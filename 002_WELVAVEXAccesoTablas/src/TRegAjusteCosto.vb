@@ -174,22 +174,22 @@ Public Class TRegAjusteCosto
     ''' Returns the record to an empty state before reuse.
     ''' </summary>
     Public Sub Initialize()
-        _Consecutivo = CInt(0)
-        _Emp_Id = CInt(0)
-        _Suc_Id = CInt(0)
-        _Ajuste_Id = CLng(0)
-        _Tipo = CInt(0)
-        _Comentario = CStr("")
-        _Estado = CStr("")
-        _Usuario_Crea = CInt(0)
+        _Consecutivo = 0
+        _Emp_Id = 0
+        _Suc_Id = 0
+        _Ajuste_Id = 0
+        _Tipo = 0
+        _Comentario = ""
+        _Estado = ""
+        _Usuario_Crea = 0
         ' Both audit dates default to 1 January 1900 rather than Date.MinValue. Code testing
         ' whether the adjustment was created or applied must compare against that date.
         _Fecha_Crea = CDate("1900/01/01")
-        _Usuario_Aplica = CInt(0)
+        _Usuario_Aplica = 0
         _Fecha_Aplica = CDate("1900/01/01")
-        _Costo_Actual = CDbl(0)
-        _Costo_Nuevo = CDbl(0)
-        _Costo_Diferencia = CDbl(0)
+        _Costo_Actual = 0
+        _Costo_Nuevo = 0
+        _Costo_Diferencia = 0
         ' Detalle becomes Nothing, not an empty DataSet. Code reading Detalle.Tables after
         ' Initialize must check for Nothing first.
         _Detalle = Nothing

@@ -186,21 +186,21 @@ Public Class TRegCalculoFactura
     ''' Resets the fields below to zero, False or an empty string before the record is reused.
     ''' </summary>
     Public Sub Initialize()
-        _Emp_id = CInt(0)
-        _Suc_id = CInt(0)
-        _Calculo_id = CLng(0)
-        _Detalle_id = CInt(0)
-        _Factura_id = CStr("")
-        _Moneda_id = CInt(0)
-        _Prov_id = CInt(0)
-        _tipo_id = CInt(0)
-        _cxp = CBool(False)
-        _subtotal_gravado = CDbl(0)
-        _subtotal_exento = CDbl(0)
-        _desc_gravado = CDbl(0)
-        _desc_exento = CDbl(0)
-        _impuesto = CDbl(0)
-        _total = CDbl(0)
+        _Emp_id = 0
+        _Suc_id = 0
+        _Calculo_id = 0
+        _Detalle_id = 0
+        _Factura_id = ""
+        _Moneda_id = 0
+        _Prov_id = 0
+        _tipo_id = 0
+        _cxp = False
+        _subtotal_gravado = 0
+        _subtotal_exento = 0
+        _desc_gravado = 0
+        _desc_exento = 0
+        _impuesto = 0
+        _total = 0
         ' The year-first text avoids day/month ambiguity between cultures. An unset fecha is
         ' therefore 1 January 1900, not Date.MinValue, and checks for an unset date must compare
         ' against that value.

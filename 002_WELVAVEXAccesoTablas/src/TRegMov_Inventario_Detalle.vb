@@ -298,35 +298,35 @@ Public Class TRegMov_Inventario_Detalle
     ''' Resets all fields so a reused line carries nothing from the previous movement line.
     ''' </summary>
     Public Sub Initialize()
-        _Emp_Id = CInt(0)
-        _Suc_Id = CInt(0)
-        _Bodega_Id = CInt(0)
-        _Mov_Id = CInt(0)
-        _Detalle_Id = CInt(0)
+        _Emp_Id = 0
+        _Suc_Id = 0
+        _Bodega_Id = 0
+        _Mov_Id = 0
+        _Detalle_Id = 0
         ' String fields reset to "" rather than Nothing. Because of the setter comparison,
         ' assigning Nothing afterwards leaves them as "".
-        _Articulo_Id = CStr(String.Empty)
+        _Articulo_Id = String.Empty
         ' With this dash-separated year-first text, an unset Fecha reads as 1 January 1900, the
         ' same default the other records parse from slash-separated text.
         _Fecha = CDate("1900-01-01")
-        _Bulto = CDec(0)
-        _Cantidad = CDec(0)
-        _Cantidad_Consignacion = CDec(0)
-        _Cantidad_Firme = CDec(0)
-        _Costo_Bruto_Unitario = CDec(0)
-        _Costo_Unitario = CDec(0)
-        _Precio_Unitario = CDec(0)
-        _SubTotal = CDec(0)
-        _Costo_Unitario_Ant = CDec(0)
-        _Costo_Bruto_Anterior = CDec(0)
-        _Estado = CStr(String.Empty)
-        _Costo_Unitario_Dolar = CDec(0)
-        _Costo_Unitario_Ant_Dolar = CDec(0)
-        _Tipo_Cambio = CDec(0)
-        _Cantidad_Recibida = CDec(0)
-        _Desc_Porc_Venta = CDec(0)
-        _Exceso = CDec(0)
-        _MsgError = CStr(String.Empty)
+        _Bulto = 0
+        _Cantidad = 0
+        _Cantidad_Consignacion = 0
+        _Cantidad_Firme = 0
+        _Costo_Bruto_Unitario = 0
+        _Costo_Unitario = 0
+        _Precio_Unitario = 0
+        _SubTotal = 0
+        _Costo_Unitario_Ant = 0
+        _Costo_Bruto_Anterior = 0
+        _Estado = String.Empty
+        _Costo_Unitario_Dolar = 0
+        _Costo_Unitario_Ant_Dolar = 0
+        _Tipo_Cambio = 0
+        _Cantidad_Recibida = 0
+        _Desc_Porc_Venta = 0
+        _Exceso = 0
+        _MsgError = String.Empty
     End Sub
 #End Region
 

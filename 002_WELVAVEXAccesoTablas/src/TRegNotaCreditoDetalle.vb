@@ -177,19 +177,19 @@ Public Class TRegNotaCreditoDetalle
     ''' Nothing, so string calls on them stay valid.
     ''' </summary>
     Public Sub Initialize()
-        _Emp_Id = CInt(0)
-        _Nota_Id = CInt(0)
-        _Detalle_Id = CInt(0)
-        _Articulo_Id = CStr("")
-        _Existencia = CDbl(0)
-        _Costo_Actual = CDbl(0)
-        _Costo_Nuevo = CDbl(0)
-        _Valor_Disminuir = CDbl(0)
-        _Modifica_Precio = CBool(False)
-        _Costo_Total_Existencia = CDbl(0)
-        _Articulo_Id_Padre = CStr("")
-        _Articulo_Id_Hijo = CStr("")
-        _Factor_Unitario = CDbl(0)
+        _Emp_Id = 0
+        _Nota_Id = 0
+        _Detalle_Id = 0
+        _Articulo_Id = ""
+        _Existencia = 0
+        _Costo_Actual = 0
+        _Costo_Nuevo = 0
+        _Valor_Disminuir = 0
+        _Modifica_Precio = False
+        _Costo_Total_Existencia = 0
+        _Articulo_Id_Padre = ""
+        _Articulo_Id_Hijo = ""
+        _Factor_Unitario = 0
     End Sub
 #End Region
 

@@ -222,25 +222,25 @@ Public Class TRegNotaCreditoEncabezado
     ''' first.
     ''' </summary>
     Public Sub Initialize()
-        _Emp_Id = CInt(0)
-        _Nota_Id = CInt(0)
-        _Prov_Id = CInt(0)
-        _Comentario = CStr("")
-        _Estado = CStr("")
-        _Usuario_Crea = CInt(0)
+        _Emp_Id = 0
+        _Nota_Id = 0
+        _Prov_Id = 0
+        _Comentario = ""
+        _Estado = ""
+        _Usuario_Crea = 0
         ' Unset creation and application dates read as 1 January 1900, not Date.MinValue.
         _Fecha_Crea = CDate("1900/01/01")
-        _Usuario_Aplica = CInt(0)
+        _Usuario_Aplica = 0
         _Fecha_Aplica = CDate("1900/01/01")
-        _Monto = CDbl(0)
-        _Porcentaje = CDbl(0)
-        _Prorrateo = CBool(False)
-        _Total_Ajuste = CDbl(0)
-        _Ajuste_Id = CInt(0)
+        _Monto = 0
+        _Porcentaje = 0
+        _Prorrateo = False
+        _Total_Ajuste = 0
+        _Ajuste_Id = 0
         _Detalle = Nothing
         _Facturas = Nothing
-        _Nota_Numero = CStr("")
-        _Suc_Id = CInt(0)
+        _Nota_Numero = ""
+        _Suc_Id = 0
     End Sub
 #End Region
 

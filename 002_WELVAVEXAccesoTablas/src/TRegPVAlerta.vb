@@ -134,23 +134,23 @@ Public Class TRegPVAlerta
     Public Sub Initialize()
         ' Puts every field back to its default so one instance can be reused for another row.
         ' Numbers and flags become zero or False, and texts become empty.
-        _Emp_Id = CType(0, Integer)
-        _Alerta_Id = CType(0, Integer)
-        _Nombre = CType("", String)
-        _Descripcion = CType("", String)
+        _Emp_Id = 0
+        _Alerta_Id = 0
+        _Nombre = ""
+        _Descripcion = ""
         ' The three dates are reset to 1900-01-01, converted from text at run time, rather than to
         ' DateTime.MinValue. Code that tests for an unset date must compare with that value.
         _Fecha_Inicio = CType("1900/01/01", DateTime)
         _Fecha_Final = CType("1900/01/01", DateTime)
         _Fecha_Actualizacion = CType("1900/01/01", DateTime)
-        _Activa = CType(False, Boolean)
+        _Activa = False
         ' Color is the only text not reset to empty. A reset alert carries "AMARILLO" until
         ' another color is assigned.
-        _Color = CType("AMARILLO", String)
-        _Busqueda_Articulo = CType(False, Boolean)
-        _Escaneo_Articulo = CType(False, Boolean)
-        _Mensaje = CType("", String)
-        _Incluir_Bitacora_Venta = CType(False, Boolean)
+        _Color = "AMARILLO"
+        _Busqueda_Articulo = False
+        _Escaneo_Articulo = False
+        _Mensaje = ""
+        _Incluir_Bitacora_Venta = False
     End Sub
     ' Members part 011 (TPVAlerta) reads and writes.
     Public Property Tipo_Alerta_Id As Integer

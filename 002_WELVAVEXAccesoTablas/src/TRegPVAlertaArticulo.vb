@@ -106,9 +106,9 @@ Public Class TRegPVAlertaArticulo
     Public Sub Initialize()
         ' Only the id, the two keys and the update date are reset. The article name, alert name,
         ' alert dates and Alerta_Activa keep whatever an earlier row left in them.
-        _Id = CType(0, Integer)
-        _Alerta_Id = CType(0, Integer)
-        _Articulo_Id = CType("", String)
+        _Id = 0
+        _Alerta_Id = 0
+        _Articulo_Id = ""
         _Fecha_Actualizacion = CType("1900/01/01", DateTime)
     End Sub
 End Class

@@ -58,11 +58,11 @@ Public Class TRegPVAlertaSucursal
     Public Sub Initialize()
         ' Resets both keys and the id to 0 and the date to 1900-01-01, and leaves the link
         ' inactive.
-        _Id = CType(0, Integer)
-        _Alerta_Id = CType(0, Integer)
-        _Sucursal_Id = CType(0, Integer)
+        _Id = 0
+        _Alerta_Id = 0
+        _Sucursal_Id = 0
         _Fecha_Actualizacion = CType("1900/01/01", DateTime)
-        _Activo = CType(False, Boolean)
+        _Activo = False
     End Sub
 End Class
 

@@ -524,31 +524,31 @@ Public Class TRegPreventa
         ' Text assigned to a Date field is converted at run time. Both this date and Factura_Fecha
         ' end as 1900-01-01, the same value the exemption date gets from New DateTime below.
         _Preventa_Fecha = "1900/01/01"
-        _Articulos = CType(0, Double)
-        _Cliente = CType("", String)
-        _Cliente_Cedula = CType("", String)
-        _Cliente_Direccion = CType("", String)
-        _Cliente_Telefono = CType("", String)
-        _Costo = CType(0, Double)
-        _Exento = CType(0, Double)
-        _Exento_Bruto = CType(0, Double)
-        _Gravado = CType(0, Double)
-        _Gravado_Bruto = CType(0, Double)
-        _Subtotal = CType(0, Double)
-        _Descuento = CType(0, Double)
-        _Descuento_Exento = CType(0, Double)
-        _Descuento_Gravado = CType(0, Double)
-        _Impuesto = CType(0, Double)
-        _Servicio = CType(0, Double)
-        _Total = CType(0, Double)
-        _Porc_Desc_Global = CType(0, Double)
+        _Articulos = 0
+        _Cliente = ""
+        _Cliente_Cedula = ""
+        _Cliente_Direccion = ""
+        _Cliente_Telefono = ""
+        _Costo = 0
+        _Exento = 0
+        _Exento_Bruto = 0
+        _Gravado = 0
+        _Gravado_Bruto = 0
+        _Subtotal = 0
+        _Descuento = 0
+        _Descuento_Exento = 0
+        _Descuento_Gravado = 0
+        _Impuesto = 0
+        _Servicio = 0
+        _Total = 0
+        _Porc_Desc_Global = 0
         _Operacion_id = 0
         _Cierre_id = 0
         _Caja_Id = 0
         _Factura_Id = 0
         _Factura_Fecha = "1900/01/01"
-        _Estado = CType(0, Long)
-        _Es_Proforma = CType(False, Boolean)
+        _Estado = 0
+        _Es_Proforma = False
         ' Detail and services become Nothing, not empty tables. Code reading them after a reset
         ' must check for Nothing first.
         _Detalle = Nothing
