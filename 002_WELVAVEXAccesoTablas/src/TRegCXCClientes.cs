@@ -37,12 +37,9 @@ namespace WELVAVEX.AccesoTablas
         public int Dia_Cobro { get; set; } = 0;
         public short TipoPlazo { get; set; } = 0;
         public int Plazo { get; set; } = 0;
-        /// <summary>
-        /// The cast gives 0 as a decimal. A decimal literal 0m would hold the same value.
-        /// </summary>
-        public decimal Interes_Mora { get; set; } = (decimal)0.0;
+        public decimal Interes_Mora { get; set; } = 0m;
         public int Dias_Gracia { get; set; } = 0;
-        public decimal Limite_Credito { get; set; } = (decimal)0.0;
+        public decimal Limite_Credito { get; set; } = 0m;
         public DateTime Fecha_UltMovi { get; set; } = new DateTime(1900, 1, 1);
         public DateTime Fecha_UltPago { get; set; } = new DateTime(1900, 1, 1);
         /// <summary>
@@ -57,7 +54,7 @@ namespace WELVAVEX.AccesoTablas
         public double Porc_Dsc { get; set; } = 0;
         public int Cadena { get; set; } = 0;
         public int Tipo_Precio { get; set; } = 0;
-        public decimal Descuento_Ventas { get; set; } = (decimal)0.0;
+        public decimal Descuento_Ventas { get; set; } = 0m;
         public bool Exento { get; set; } = false;
         public int Moneda { get; set; } = 0;
         public string Telefono2 { get; set; } = "";
@@ -67,7 +64,7 @@ namespace WELVAVEX.AccesoTablas
         public string Rep_Legal { get; set; } = "";
         public DateTime Letra_Fecha { get; set; } = new DateTime(1900, 1, 1);
         public DateTime Letra_Fecha_Venc { get; set; } = new DateTime(1900, 1, 1);
-        public decimal Letra_Monto { get; set; } = (decimal)0.0;
+        public decimal Letra_Monto { get; set; } = 0m;
         public string Letra_Observacion { get; set; } = "";
         public string TelResidencia { get; set; } = "";
         public string Letra_Tomo { get; set; } = "";
@@ -116,9 +113,9 @@ namespace WELVAVEX.AccesoTablas
         /// The amount pairs with TipoRebajoPlanilla, and the ND amount pairs with the ND type. Each
         /// type and its amount are set together.
         /// </summary>
-        public decimal MontoRebajoPlanilla { get; set; } = (decimal)0.0;
+        public decimal MontoRebajoPlanilla { get; set; } = 0m;
         public short TipoRebajoPlanillaND { get; set; } = 0;
-        public decimal MontoRebajoPlanillaND { get; set; } = (decimal)0.0;
+        public decimal MontoRebajoPlanillaND { get; set; } = 0m;
         public int DiasGraciaMora { get; set; } = 0;
         public int Cuenta_Mora { get; set; } = 0;
         public int Centro_Costo_Credito { get; set; } = 0;
