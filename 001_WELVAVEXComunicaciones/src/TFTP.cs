@@ -176,7 +176,7 @@ namespace WELVAVEX.Comunicaciones
         /// </summary>
         private bool ExisteArchivo(string pNombreArchivo, string pUrl, string pUsuario, string pContrasena)
         {
-            var forceCanNotFindFile = true;
+            var existe = true;
             try
             {
                 FtpWebRequest request = (FtpWebRequest)WebRequest.Create(pUrl + "/" + pNombreArchivo);
@@ -194,7 +194,7 @@ namespace WELVAVEX.Comunicaciones
                     if (response.StatusCode == FtpStatusCode.ActionNotTakenFileUnavailable)
                     {
                         //---- No se encontró el archivo indicado. 
-                        forceCanNotFindFile = false;
+                        existe = false;
                     }
                     else
                     {
@@ -203,7 +203,7 @@ namespace WELVAVEX.Comunicaciones
                 }
             }
 
-            return forceCanNotFindFile;
+            return existe;
         }
 
         /// <summary>
@@ -212,7 +212,7 @@ namespace WELVAVEX.Comunicaciones
         /// </summary>
         private bool ExisteDirectorio(string pUrl, string pUsuario, string pContrasena, string pNombreCarpeta)
         {
-            var forceCanNotFindFile = true;
+            var existe = true;
             try
             {
                 FtpWebRequest request = (FtpWebRequest)WebRequest.Create(pUrl + "/" + pNombreCarpeta);
@@ -230,7 +230,7 @@ namespace WELVAVEX.Comunicaciones
                     if (response.StatusCode == FtpStatusCode.ActionNotTakenFileUnavailable)
                     {
                         //---- No se encontró el archivo indicado. 
-                        forceCanNotFindFile = false;
+                        existe = false;
                     }
                     else
                     {
@@ -239,7 +239,7 @@ namespace WELVAVEX.Comunicaciones
                 }
             }
 
-            return forceCanNotFindFile;
+            return existe;
         }
         #endregion
     }
