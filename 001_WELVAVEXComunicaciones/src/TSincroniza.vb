@@ -1020,7 +1020,6 @@ Public Class TSincroniza
 
     Private Function conversion(filename As String) As Byte()
         Try
-            Dim encoderShowsAsFailed As String = ""
             If Not System.IO.File.Exists(filename) Then
                 Return Nothing
             End If
