@@ -76,15 +76,15 @@ Public Class TAsiento
             ' All five key fields must be set in Col beforehand. The remaining conditions join the
             ' branch and the creating user, so an entry whose branch or user row is missing is not
             ' found.
-            Qry.Where(New TField("A", "Emp_id"), TAsiento.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("A", "Cadena_id"), TAsiento.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            Qry.Where(New TField("A", "Suc_id"), TAsiento.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("A", "Asiento_Tipo"), TAsiento.eOperadores.Igual, New TValue(_Cols.Tipo))
-            Qry.Where(New TField("A", "Asiento_Id"), TAsiento.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
+            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Qry.Where(New TField("A", "Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
 
-            Qry.Where(New TField("A", "Emp_id"), TAsiento.eOperadores.Igual, New TField("S", "Emp_id"))
-            Qry.Where(New TField("A", "Suc_id"), TAsiento.eOperadores.Igual, New TField("S", "Suc_id"))
-            Qry.Where(New TField("U", "Usuario_id"), TAsiento.eOperadores.Igual, New TField("A", "Asiento_Usuario_Crea"))
+            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
+            Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
+            Qry.Where(New TField("U", "Usuario_id"), OperadoresFiltros.Igual, New TField("A", "Asiento_Usuario_Crea"))
 
             If Qry.Open Then
                 ' No rows clears Col and returns False with "No hay datos".
@@ -158,30 +158,30 @@ Public Class TAsiento
             Qry.From(New TFrom("CON_Asiento_Encabezado", "A", True))
             Qry.From(New TFrom("Sucursal", "B", True))
 
-            Qry.Where(New TField("A", "Emp_id"), TAsiento.eOperadores.Igual, New TValue(Param.Empresa))
+            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' A Sucursal of 0 or less lists all branches.
-            If Param.Sucursal > 0 Then Qry.Where(New TField("A", "Suc_id"), TAsiento.eOperadores.Igual, New TValue(Param.Sucursal))
+            If Param.Sucursal > 0 Then Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' A Tipo_Asiento of "0" lists all types.
-            If Param.Tipo_Asiento <> "0" Then Qry.Where(New TField("A", "Asiento_Tipo"), TAsiento.eOperadores.Igual, New TValue(Param.Tipo_Asiento))
+            If Param.Tipo_Asiento <> "0" Then Qry.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(Param.Tipo_Asiento))
 
-            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), TAsiento.eOperadores.Mayor_Igual, New TValue(Param.FechaDesde))
+            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
             ' The upper bound is the day after FechaHasta with a strict less-than, so entries
             ' created at any time on the last day are included. When FechaHasta is the 10th with
             ' no time part, the condition is Fecha_Crea before midnight of the 11th.
-            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), TAsiento.eOperadores.Menor, New TValue(Param.FechaHasta.AddDays(1)))
+            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
 
-            Qry.Where(New TField("B", "Emp_Id"), TAsiento.eOperadores.Igual, New TField("A", "Emp_Id"))
-            Qry.Where(New TField("B", "Suc_Id"), TAsiento.eOperadores.Igual, New TField("A", "Suc_Id"))
+            Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Qry.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
 
             ' An empty Estado lists every state. Asking for DE also matches NC, since both are
             ' shown as DESCUADRADO.
             If Param.Estado <> "" Then
                 If Param.Estado = "DE" Then
-                    Qry.WhereOR(New TField("A", "Asiento_Estado"), TAsiento.eOperadores.Igual, New TValue("NC"))
-                    Qry.WhereOR(New TField("A", "Asiento_Estado"), TAsiento.eOperadores.Igual, New TValue(Param.Estado))
+                    Qry.WhereOR(New TField("A", "Asiento_Estado"), OperadoresFiltros.Igual, New TValue("NC"))
+                    Qry.WhereOR(New TField("A", "Asiento_Estado"), OperadoresFiltros.Igual, New TValue(Param.Estado))
                 Else
-                    Qry.Where(New TField("A", "Asiento_Estado"), TAsiento.eOperadores.Igual, New TValue(Param.Estado))
+                    Qry.Where(New TField("A", "Asiento_Estado"), OperadoresFiltros.Igual, New TValue(Param.Estado))
                 End If
             End If
             If Qry.Open Then
@@ -312,12 +312,12 @@ Public Class TAsiento
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("Consecutivo"))
             Qry.From(New TFrom("Con_Asiento_Detalle", True))
-            Qry.Where(New TField("Emp_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("Cadena_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            Qry.Where(New TField("Suc_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("Asiento_Tipo"), TQuery.eOperadores.Igual, New TValue(_Cols.Tipo))
-            Qry.Where(New TField("Asiento_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
-            Qry.Where(New TField("Asiento_Cuenta_Conta"), TQuery.eOperadores.Igual, New TValue(""))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            Qry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Qry.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
+            Qry.Where(New TField("Asiento_Cuenta_Conta"), OperadoresFiltros.Igual, New TValue(""))
 
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
@@ -350,22 +350,22 @@ Public Class TAsiento
 
             Upd.Table = "CON_Asiento_Detalle"
             Upd.SetValue("Asiento_Cuenta_Conta", New TValue(pCuenta))
-            Upd.Where(New TField("Emp_id"), TUpdate.eOperadores.Igual, New TValue(Param.Empresa))
-            Upd.Where(New TField("Cadena_id"), TUpdate.eOperadores.Igual, New TValue(Param.Cadena))
-            Upd.Where(New TField("Suc_id"), TUpdate.eOperadores.Igual, New TValue(Param.Sucursal))
-            Upd.Where(New TField("Asiento_Tipo"), TUpdate.eOperadores.Igual, New TValue(pTipoAsiento))
-            Upd.Where(New TField("Asiento_Id"), TUpdate.eOperadores.Igual, New TValue(Param.Id))
-            Upd.Where(New TField("Asiento_Cuenta_ID"), TUpdate.eOperadores.Igual, New TValue(Param.CuentaID))
+            Upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Upd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+            Upd.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Upd.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(pTipoAsiento))
+            Upd.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            Upd.Where(New TField("Asiento_Cuenta_ID"), OperadoresFiltros.Igual, New TValue(Param.CuentaID))
 
             If Upd.Execute Then
                 Upd.Clear()
                 Upd.Table = "CON_Asiento_Definicion"
                 Upd.SetValue("Asiento_Cuenta_Conta", New TValue(pCuenta))
                 Upd.SetValue("Asiento_Cuenta_Conta_Nombre", New TValue(pNombre))
-                Upd.Where(New TField("Emp_id"), TUpdate.eOperadores.Igual, New TValue(Param.Empresa))
-                Upd.Where(New TField("Suc_id"), TUpdate.eOperadores.Igual, New TValue(Param.Sucursal))
-                Upd.Where(New TField("Asiento_Tipo"), TUpdate.eOperadores.Igual, New TValue(pTipoAsiento))
-                Upd.Where(New TField("Asiento_Cuenta_id"), TUpdate.eOperadores.Igual, New TValue(Param.CuentaID))
+                Upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                Upd.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                Upd.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(pTipoAsiento))
+                Upd.Where(New TField("Asiento_Cuenta_id"), OperadoresFiltros.Igual, New TValue(Param.CuentaID))
 
                 If upd.Execute Then
                     _Transaccion.Commit()
@@ -397,13 +397,13 @@ Public Class TAsiento
 
             Upd.Table = "CON_Asiento_Detalle"
             Upd.SetValue("Asiento_CC_Conta", New TValue(pCentro))
-            Upd.Where(New TField("Emp_id"), TUpdate.eOperadores.Igual, New TValue(Param.Empresa))
-            Upd.Where(New TField("Cadena_id"), TUpdate.eOperadores.Igual, New TValue(Param.Cadena))
-            Upd.Where(New TField("Suc_id"), TUpdate.eOperadores.Igual, New TValue(Param.Sucursal))
-            Upd.Where(New TField("Asiento_Tipo"), TUpdate.eOperadores.Igual, New TValue(pTipoAsiento))
-            Upd.Where(New TField("Asiento_Id"), TUpdate.eOperadores.Igual, New TValue(Param.Id))
-            Upd.Where(New TField("Asiento_Cuenta_ID"), TUpdate.eOperadores.Igual, New TValue(Param.CuentaID))
-            Upd.Where(New TField("Asiento_CC_Conta"), TUpdate.eOperadores.Igual, New TValue(""))
+            Upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Upd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+            Upd.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Upd.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(pTipoAsiento))
+            Upd.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            Upd.Where(New TField("Asiento_Cuenta_ID"), OperadoresFiltros.Igual, New TValue(Param.CuentaID))
+            Upd.Where(New TField("Asiento_CC_Conta"), OperadoresFiltros.Igual, New TValue(""))
 
             If Upd.Execute Then
                 _Transaccion.Commit()
@@ -488,13 +488,13 @@ Public Class TAsiento
                 .Selected(xCredito)
                 .From(New TFrom(TEMP, "A", True))
                 .From(New TFrom("CON_Asiento_Detalle", "B", True))
-                .Where(New TField("A", "Emp_Id"), Acceso_Generico.eOperadores.Igual, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Cadena_Id"), Acceso_Generico.eOperadores.Igual, New TField("B", "Cadena_Id"))
-                .Where(New TField("A", "Suc_Id"), Acceso_Generico.eOperadores.Igual, New TField("B", "Suc_Id"))
-                .Where(New TField("A", "Asiento_Id"), Acceso_Generico.eOperadores.Igual, New TField("B", "Asiento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                .Where(New TField("A", "Asiento_Id"), OperadoresFiltros.Igual, New TField("B", "Asiento_Id"))
                 ' The join includes Asiento_Tipo, so each row passed in selects entry lines by
                 ' type as well as by company, chain, branch and id.
-                .Where(New TField("A", "Asiento_Tipo"), Acceso_Generico.eOperadores.Igual, New TField("B", "Asiento_Tipo"))
+                .Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TField("B", "Asiento_Tipo"))
                 .OrdenBy(New TField("A", "Asiento_Id"), TipoOrden.ASC)
             End With
 
@@ -621,12 +621,12 @@ Public Class TAsiento
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("Consecutivo"))
             Qry.From(New TFrom("Con_Asiento_Detalle", True))
-            Qry.Where(New TField("Emp_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("Cadena_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            Qry.Where(New TField("Suc_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("Asiento_Tipo"), TQuery.eOperadores.Igual, New TValue(_Cols.Tipo))
-            Qry.Where(New TField("Asiento_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
-            Qry.Where(New TField("Asiento_CC_Conta"), TQuery.eOperadores.Igual, New TValue(""))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            Qry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Qry.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
+            Qry.Where(New TField("Asiento_CC_Conta"), OperadoresFiltros.Igual, New TValue(""))
 
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
@@ -716,11 +716,11 @@ Public Class TAsiento
 
             Qry.From(New TFrom("CON_Asiento_Detalle", "A", True))
 
-            Qry.Where(New TField("A", "Emp_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("A", "Cadena_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            Qry.Where(New TField("A", "Suc_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("A", "Asiento_Tipo"), TQuery.eOperadores.Igual, New TValue(pTipo))
-            Qry.Where(New TField("A", "Asiento_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
+            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
+            Qry.Where(New TField("A", "Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
 
             Qry.OrdenBy(New TField("A", "Asiento_Documento"), TipoOrden.ASC)
 
@@ -749,11 +749,11 @@ Public Class TAsiento
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("Asiento_Diferencia_Total"))
             Qry.From(New TFrom("Con_Asiento_Encabezado", True))
-            Qry.Where(New TField("Emp_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("Cadena_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            Qry.Where(New TField("Suc_id"), TQuery.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("Asiento_Tipo"), TQuery.eOperadores.Igual, New TValue(_Cols.Tipo))
-            Qry.Where(New TField("Asiento_Id"), TQuery.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
+            Qry.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            Qry.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Qry.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
 
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
@@ -783,11 +783,11 @@ Public Class TAsiento
             Dim upd As New TUpdate(_Transaccion.Conexion)
             upd.Table = "Con_Asiento_Encabezado"
             upd.SetValue("Asiento_Estado", New TValue(pEstado))
-            upd.Where(New TField("Emp_id"), Acceso_Generico.eOperadores.Igual, New TValue(_Cols.Emp_id))
-            upd.Where(New TField("Cadena_id"), Acceso_Generico.eOperadores.Igual, New TValue(_Cols.Cadena_id))
-            upd.Where(New TField("Suc_id"), Acceso_Generico.eOperadores.Igual, New TValue(_Cols.Suc_id))
-            upd.Where(New TField("Asiento_Tipo"), Acceso_Generico.eOperadores.Igual, New TValue(_Cols.Tipo))
-            upd.Where(New TField("Asiento_Id"), Acceso_Generico.eOperadores.Igual, New TValue(_Cols.Asiento_Id))
+            upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            upd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_id))
+            upd.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            upd.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            upd.Where(New TField("Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
             If upd.Execute Then
                 Return True
             Else
