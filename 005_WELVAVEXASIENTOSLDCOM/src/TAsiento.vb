@@ -14,15 +14,6 @@ Public Class TAsiento
         MyBase.New(pConexion)
     End Sub
     ''' <summary>
-    ''' The filter operators as this class's callers name them, as in TAsiento.eOperadores.Igual
-    ''' (the same as TQuery.eOperadores).
-    ''' </summary>
-    Public Shared ReadOnly Property eOperadores() As OperadoresFiltros
-        Get
-            Return OperadoresFiltros.Igual
-        End Get
-    End Property
-    ''' <summary>
     ''' Holds the key of the current entry; the checks and updates below read it instead of taking
     ''' it as parameters.
     ''' </summary>
