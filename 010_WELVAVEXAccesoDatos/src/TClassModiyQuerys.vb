@@ -21,39 +21,39 @@ Public Class TInsert
 
     Public Overrides Sub Genere_Query()
         Dim Rta As Boolean = True
-        Dim _From As String = Genere_From()
-        Dim _select As String = ""
-        Dim _Values As String = ""
+        Dim vFrom As String = Genere_From()
+        Dim vSelect As String = ""
+        Dim vValues As String = ""
         Dim expresion As TInto
-        If _From.Trim = "" Then
+        If vFrom.Trim = "" Then
 
             For Each expresion In _InsertInto
                 If Rta Then
-                    _select = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
-                    _Values = " Values" & vbCr & "( " & expresion.Exp(_BD)
+                    vSelect = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
+                    vValues = " Values" & vbCr & "( " & expresion.Exp(_BD)
                     Rta = False
                 Else
-                    _select = _select & ", " & expresion.Campo
-                    _Values = _Values & "," & expresion.Exp(_BD)
+                    vSelect = vSelect & ", " & expresion.Campo
+                    vValues = vValues & "," & expresion.Exp(_BD)
                 End If
 
 
             Next
 
-            _Sql = _select & " )" & vbCr & _Values & " )"
+            _Sql = vSelect & " )" & vbCr & vValues & " )"
         Else
             For Each expresion In _InsertInto
                 If Rta Then
-                    _select = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
-                    _Values = " (Select " & expresion.exp(_BD)
+                    vSelect = " Insert into " & _Table & vbCr & " ( " & expresion.Campo
+                    vValues = " (Select " & expresion.exp(_BD)
                     Rta = False
                 Else
-                    _select = _select & ", " & expresion.Campo
-                    _Values = _Values & "," & expresion.Exp(_BD)
+                    vSelect = vSelect & ", " & expresion.Campo
+                    vValues = vValues & "," & expresion.Exp(_BD)
                 End If
 
             Next
-            _Sql = _select & " )" & " " & vbCr & _Values & vbCr & _From & Genere_Where() & Genere_Exists() & Genere_groupBy() & Genere_having() & " ) "
+            _Sql = vSelect & " )" & " " & vbCr & vValues & vbCr & vFrom & Genere_Where() & Genere_Exists() & Genere_groupBy() & Genere_having() & " ) "
 
         End If
     End Sub
