@@ -626,7 +626,7 @@ Public Class TStandarQuery : Inherits TSql
     Protected Overridable Function Genere_Groupby() As String
         Dim vDatas As TExpresion
         Dim vBD As TipoBaseDatos = _BD
-        Dim vPrimeraVez As String = True
+        Dim vPrimeraVez As Boolean = True
         Dim vRet As String = ""
         If _Groupby.Count > 0 Then
             For Each vDatas In _Groupby
