@@ -238,7 +238,7 @@ Public Class TParametrosEmpresa
 
             Q2.Table = "Parametro"
             Q2.Where(New Datos.TField("Emp_Id"), Datos.OperadoresFiltros.Igual, New Datos.TValue(_Param.Emp_id))
-            Q2.Where(New Datos.TField("Parametro_Nombre"), Datos.OperadoresFiltros.Diferent, New Datos.TValue(pg_RptSistemaFactCedi))
+            Q2.Where(New Datos.TField("Parametro_Nombre"), Datos.OperadoresFiltros.Diferente, New Datos.TValue(pg_RptSistemaFactCedi))
 
             If Q2.Execute = False Then
                 Throw New Exception(Q2.MSG_Error)
