@@ -138,7 +138,7 @@ Public Class TAsiento
             Qry.Selected(New TField("A", "Cadena_id", "EmpConta"))
             Qry.Selected(New TField("A", "Suc_id", "Sucursal"))
             Qry.Selected(New TField("B", "Suc_Nombre", "Nombre"))
-            Qry.Selected(New TDateTOString(New TField("A", "Asiento_Fecha_Crea"), FormatoFechas.dd_Mes_AA, "Fecha"))
+            Qry.Selected(New TDateTOString(New TField("A", "Asiento_Fecha_Crea"), FormatoFechas.ddMMYYYY, "Fecha"))
             Qry.Selected(xTipo)
             Qry.Selected(xEstado)
 
@@ -695,7 +695,7 @@ Public Class TAsiento
             Qry.Selected(New TField("A", "Consecutivo", "ID"))
             Qry.Selected(New TField("A", "Asiento_Cuenta_ID", "Asiento"))
             Qry.Selected(New TField("A", "Asiento_Documento", "Documento"))
-            Qry.Selected(New TDateTOString(New TField("A", "Asiento_Fecha"), FormatoFechas.dd_Mes_AA, "Movimiento"))
+            Qry.Selected(New TDateTOString(New TField("A", "Asiento_Fecha"), FormatoFechas.ddMMYYYY, "Movimiento"))
             Qry.Selected(New TField("A", "Asiento_Cuenta_Conta", "Cuenta"))
             Qry.Selected(New TField("A", "Asiento_CC_Conta", "Centro_Costo"))
             Qry.Selected(New TField("A", "Cadena_ID", "Cadena"))
