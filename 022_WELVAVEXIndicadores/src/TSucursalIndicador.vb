@@ -203,8 +203,8 @@ Public Class TSucursalIndicador
 
             ' Any other filter type adds no condition, so all rows are returned.
             If Param.TipoFiltro = TParam.Nombre Then
-                ' StartLike matches names that begin with Param.Nombre.
-                Query.Where(New TField("Indicador_Nombre"), OperadoresFiltros.StartLike, New TConjunto(Param.Nombre))
+                ' Parecido matches names that contain Param.Nombre anywhere (Like '%...%').
+                Query.Where(New TField("Indicador_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Query.Where(New TField("Indicador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -260,7 +260,7 @@ Public Class TSucursalIndicador
             Query.From(New TFrom("Sucursal_Indicador", "A", True))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("Indicador_Nombre"), OperadoresFiltros.StartLike, New TConjunto(Param.Nombre))
+                Query.Where(New TField("Indicador_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Query.Where(New TField("Indicador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
