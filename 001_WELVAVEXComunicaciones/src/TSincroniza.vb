@@ -387,7 +387,7 @@ Public Class TSincroniza
             wSpSql.Clear()
             wSpSql.ResultData = True
             wSpSql.SpName = "Convierte_Cadena"
-            wSpSql.Param(New TValue(pRuta), TTipoParamSP.Entrada)
+            wSpSql.Param(New TValue(pRuta), TTipoParamSP.Input)
             If wSpSql.Execute Then
                 wByParArchivo = wSpSql.Data.Rows(0)(0)
             End If
@@ -492,8 +492,8 @@ Public Class TSincroniza
                     .Clear()
                     .ResultData = True
                     .SpName = "Sinc_Genera_Estructuras"
-                    .Param(New TValue(wDrt("Tabla_Nombre")), TTipoParamSP.Entrada)
-                    .Param(New TValue(wDrt("Tabla_Columnas")), TTipoParamSP.Entrada)
+                    .Param(New TValue(wDrt("Tabla_Nombre")), TTipoParamSP.Input)
+                    .Param(New TValue(wDrt("Tabla_Columnas")), TTipoParamSP.Input)
                     If .Execute Then
                         wEstructura = .Data.Rows(0)(0)
                     End If
@@ -565,13 +565,13 @@ Public Class TSincroniza
                 With wSpSql
                     .ResultData = True
                     .SpName = "Sincroniza_Genera_Registro"
-                    .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Fecha), TTipoParamSP.Entrada)
-                    .Param(New TValue(wDr("Tabla_Nombre")), TTipoParamSP.Entrada)
-                    .Param(New TConjuntoString(wDr("Tabla_Columnas")), TTipoParamSP.Entrada)
-                    .Param(New TConjuntoString(wDr("Tabla_Filtros")), TTipoParamSP.Entrada)
-                    .Param(New TValue(wDr("Tabla_CampoFiltro_Fecha")), TTipoParamSP.Entrada)
+                    .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Fecha), TTipoParamSP.Input)
+                    .Param(New TValue(wDr("Tabla_Nombre")), TTipoParamSP.Input)
+                    .Param(New TConjuntoString(wDr("Tabla_Columnas")), TTipoParamSP.Input)
+                    .Param(New TConjuntoString(wDr("Tabla_Filtros")), TTipoParamSP.Input)
+                    .Param(New TValue(wDr("Tabla_CampoFiltro_Fecha")), TTipoParamSP.Input)
                     If Not .Execute Then
                         METODOS.Save_Msg(Me, .MSG_Error, "Genera Registros")
                         _MsgError = .MSG_Error
@@ -621,8 +621,8 @@ Public Class TSincroniza
                     .Clear()
                     .ResultData = True
                     .SpName = "Sinc_Genera_Estructuras"
-                    .Param(New TValue(wDrt("Tabla_Nombre")), TTipoParamSP.Entrada)
-                    .Param(New TValue(""), TTipoParamSP.Entrada)
+                    .Param(New TValue(wDrt("Tabla_Nombre")), TTipoParamSP.Input)
+                    .Param(New TValue(""), TTipoParamSP.Input)
                     If .Execute Then
                         wEstructura = .Data.Rows(0)(0)
                     End If
@@ -653,11 +653,11 @@ Public Class TSincroniza
             With wSpSql
                 .ResultData = True
                 .SpName = "Sincroniza_Registros_to_Server"
-                .Param(New TValue(pTablas), TTipoParamSP.Entrada)
-                .Param(New TConjuntoString(Replace(pCampo, "¤", ",")), TTipoParamSP.Entrada)
-                .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                .Param(New TValue(_Cols.Fecha), TTipoParamSP.Entrada)
+                .Param(New TValue(pTablas), TTipoParamSP.Input)
+                .Param(New TConjuntoString(Replace(pCampo, "¤", ",")), TTipoParamSP.Input)
+                .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                .Param(New TValue(_Cols.Fecha), TTipoParamSP.Input)
                 If Not .Execute Then
                     METODOS.Save_Msg(Me, .MSG_Error, "Genera Registros")
                     _MsgError = .MSG_Error
