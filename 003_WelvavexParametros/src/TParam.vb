@@ -64,8 +64,8 @@ Public Class TParametrosKiosco
             mQry.From(New TFrom("Parametro_Kiosco", "P", True))
             ' Inner join on Kiosco, so rows come back only when the kiosk exists and has
             ' parameter rows. A missing kiosk and a kiosk with no settings look the same.
-            mQry.Where(New TField("P", pt_Kiosco_Id), OperadoresFiltros.opIgual, New TField("K", pt_Kiosco_Id))
-            mQry.Where(New TField("K", pt_Kiosco_Id), OperadoresFiltros.opIgual, New TValue(pKiosco_id))
+            mQry.Where(New TField("P", pt_Kiosco_Id), OperadoresFiltros.Igual, New TField("K", pt_Kiosco_Id))
+            mQry.Where(New TField("K", pt_Kiosco_Id), OperadoresFiltros.Igual, New TValue(pKiosco_id))
             If mQry.Open = False Then
                 Save_Msg(Me, mQry.MSG_Error, "Load")
                 _MsgError = mQry.MSG_Error
@@ -94,7 +94,7 @@ Public Class TParametrosKiosco
             ' The delete must run before the inserts. Otherwise each Save would add a second
             ' row per setting name, and Load would keep whichever row came last.
             mDel.Table = "Parametro_Kiosco"
-            mDel.Where(New TField(pt_Kiosco_Id), OperadoresFiltros.opIgual, New TValue(_Param.Kiosco_Id))
+            mDel.Where(New TField(pt_Kiosco_Id), OperadoresFiltros.Igual, New TValue(_Param.Kiosco_Id))
             If mDel.Execute = False Then
                 Throw New Exception(mDel.MSG_Error)
             End If
@@ -260,13 +260,13 @@ Public Class TParametrosTaller
             mQry.From(New TFrom("Empresa", "E", True))
             mQry.From(New TFrom("Taller", "T", True))
             mQry.From(New TFrom("Taller_Parametros", "A", True))
-            mQry.Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
+            mQry.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             ' Inner joins through Empresa and Taller, so no rows come back if the company or
             ' workshop is missing or has no parameters.
-            mQry.Where(New TField("T", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E", "Emp_Id"))
-            mQry.Where(New TField("T", "Taller_Id"), OperadoresFiltros.opIgual, New TValue(pTaller_id))
-            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("T", "Emp_Id"))
-            mQry.Where(New TField("A", "Taller_Id"), OperadoresFiltros.opIgual, New TField("T", "Taller_Id"))
+            mQry.Where(New TField("T", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            mQry.Where(New TField("T", "Taller_Id"), OperadoresFiltros.Igual, New TValue(pTaller_id))
+            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("T", "Emp_Id"))
+            mQry.Where(New TField("A", "Taller_Id"), OperadoresFiltros.Igual, New TField("T", "Taller_Id"))
             If mQry.Open = False Then
                 Save_Msg(Me, mQry.MSG_Error, "Load")
                 _MsgError = mQry.MSG_Error
@@ -292,8 +292,8 @@ Public Class TParametrosTaller
             Dim mIns As New TInsert(_Transaccion.Conexion)
             Dim mDel As New TDelete(_Transaccion.Conexion)
             mDel.Table = "Taller_Parametros"
-            mDel.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Param.Empresa))
-            mDel.Where(New TField("Taller_Id"), OperadoresFiltros.opIgual, New TValue(_Param.Taller))
+            mDel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            mDel.Where(New TField("Taller_Id"), OperadoresFiltros.Igual, New TValue(_Param.Taller))
             If mDel.Execute = False Then
                 Throw New Exception(mDel.MSG_Error)
             End If

@@ -417,8 +417,8 @@ Public Class TParametrosGeneral
             Q1.Selected(New TField("A", "Parametro_Nombre"))
             Q1.Selected(New TField("A", "Parametro_Valor"))
             Q1.From(New TFrom("Parametro_Generales", "A", True))
-            ' The filter uses the Contenido_En operator with a TConjunto built from the argument.
-            Q1.Where(New TField("A", "Parametro_Nombre"), OperadoresFiltros.Contenido_En, New TConjunto(pParametro_Nombre))
+            ' The filter uses the En (SQL in) operator with a TConjunto built from the argument.
+            Q1.Where(New TField("A", "Parametro_Nombre"), OperadoresFiltros.En, New TConjunto(pParametro_Nombre))
 
             If Q1.Open Then
                 Lista_Parametro_Nombre = Q1.Data
