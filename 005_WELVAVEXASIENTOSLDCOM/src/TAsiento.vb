@@ -155,7 +155,7 @@ Public Class TAsiento
             ' A Tipo_Asiento of "0" lists all types.
             If Param.Tipo_Asiento <> "0" Then Qry.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(Param.Tipo_Asiento))
 
-            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
+            Qry.Where(New TField("A", "Asiento_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             ' The upper bound is the day after FechaHasta with a strict less-than, so entries
             ' created at any time on the last day are included. When FechaHasta is the 10th with
             ' no time part, the condition is Fecha_Crea before midnight of the 11th.
@@ -210,9 +210,9 @@ Public Class TAsiento
                 sp.Clear()
                 sp.SpName = "Con_Asientos_Generar"
 
-                sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-                sp.Param(New TValue(CInt(suc)), TTipoParamSP.Entrada)
-                sp.Param(New TValue(_Cols.Usuario_Crea), TTipoParamSP.Entrada)
+                sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+                sp.Param(New TValue(CInt(suc)), TTipoParamSP.Input)
+                sp.Param(New TValue(_Cols.Usuario_Crea), TTipoParamSP.Input)
 
                 If Not sp.Execute Then
                     Throw New Exception(sp.MSG_Error)
@@ -254,12 +254,12 @@ Public Class TAsiento
                         If Not Asiento_Tiene_Centros_Vacios() Then
                             sp.Clear()
                             sp.SpName = "CON_Asiento_Enviar"
-                            sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-                            sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Entrada)
-                            sp.Param(New TValue(_Cols.Tipo), TTipoParamSP.Entrada)
-                            sp.Param(New TValue(_Cols.Asiento_Id), TTipoParamSP.Entrada)
-                            sp.Param(New TValue(_Cols.Usuario_Envia), TTipoParamSP.Entrada)
-                            sp.Param(New TValue(pConsolidado), TTipoParamSP.Entrada)
+                            sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+                            sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+                            sp.Param(New TValue(_Cols.Tipo), TTipoParamSP.Input)
+                            sp.Param(New TValue(_Cols.Asiento_Id), TTipoParamSP.Input)
+                            sp.Param(New TValue(_Cols.Usuario_Envia), TTipoParamSP.Input)
+                            sp.Param(New TValue(pConsolidado), TTipoParamSP.Input)
 
 
                             If Not sp.Execute Then
@@ -486,7 +486,7 @@ Public Class TAsiento
                 ' The join includes Asiento_Tipo, so each row passed in selects entry lines by
                 ' type as well as by company, chain, branch and id.
                 .Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TField("B", "Asiento_Tipo"))
-                .OrdenBy(New TField("A", "Asiento_Id"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "Asiento_Id"), TipoOrden.Ascendente)
             End With
 
             If Qry.Open Then
@@ -713,7 +713,7 @@ Public Class TAsiento
             Qry.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
             Qry.Where(New TField("A", "Asiento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Id))
 
-            Qry.OrdenBy(New TField("A", "Asiento_Documento"), TipoOrden.ASC)
+            Qry.OrdenBy(New TField("A", "Asiento_Documento"), TipoOrden.Ascendente)
 
             If Qry.Open Then
                 Qry.Data.TableName = "Detalle"

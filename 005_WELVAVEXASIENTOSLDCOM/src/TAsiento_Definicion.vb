@@ -286,7 +286,7 @@ Public Class TAsiento_Definicion
             Sql_Query.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue("GENERAL"))
 
             ' The three keys are joined into one comma-separated list for the IN filter.
-            Sql_Query.Where(New TField("Asiento_Cuenta_Id"), OperadoresFiltros.[In], New TConjuntoString(TAR1 & "," & TAR2 & "," & TAR3))
+            Sql_Query.Where(New TField("Asiento_Cuenta_Id"), OperadoresFiltros.En, New TConjuntoString(TAR1 & "," & TAR2 & "," & TAR3))
 
             If Sql_Query.Open Then
                 ' The card counts as defined only when exactly three rows come back. Any other
