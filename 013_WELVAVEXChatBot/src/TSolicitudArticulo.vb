@@ -230,7 +230,7 @@ Public Class TSolicitudArticulo
                     ' The match score must reach 70% of the search text length, rounded by
                     ' Convert.ToInt32. Example: 10 characters need a score of 7, and 12 characters
                     ' need 8 (8.4 rounded).
-                    .Where(New TField("CA", "Score"), OperadoresFiltros.MayorIgual, New TValue(Convert.ToInt32((pParam.Nombre.Length * 0.70))))
+                    .Where(New TField("CA", "Score"), OperadoresFiltros.MayorOIgual, New TValue(Convert.ToInt32((pParam.Nombre.Length * 0.70))))
                 End If
 
             End With
@@ -418,8 +418,8 @@ Public Class TSolicitudArticulo
                 .Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pParam.Cliente))
                 ' A list counts only while the current date and time lies between ListaP_Desde and
                 ' ListaP_Hasta, both ends included, and ListaP_Activa is 1.
-                .Where(New TField("C", "ListaP_Desde"), OperadoresFiltros.MenorIgual, New TValue(Now))
-                .Where(New TField("C", "ListaP_Hasta"), OperadoresFiltros.MayorIgual, New TValue(Now))
+                .Where(New TField("C", "ListaP_Desde"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("C", "ListaP_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(Now))
                 .Where(New TField("C", "ListaP_Activa"), OperadoresFiltros.Igual, New TValue(1))
 
             End With
@@ -622,10 +622,10 @@ Public Class TSolicitudArticulo
                 ' Date and time are checked separately. The date must lie between start and end
                 ' date, and the time of day between start and end hour. A window of 08:00 to 12:00
                 ' therefore applies only during those hours on each day of the range.
-                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
                 ' Day columns run from Descuento_Dia1 to Descuento_Dia7, with Monday as 1.
                 ' DayOfWeek gives Sunday as 0, so it is mapped to 7. Saturday reads Descuento_Dia6
                 ' and Sunday reads Descuento_Dia7.
@@ -708,10 +708,10 @@ Public Class TSolicitudArticulo
                 .Where(New TField("DV", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
                 .Where(New TField("DV", "Descuento_Aplica_Express"), OperadoresFiltros.Igual, New TValue(0))
                 .Where(New TField("DV", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
-                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
                 .Where(New TField("DV", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
                 .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
                 .Where(New TField("", "(( Descuento_Aplica_Cliente=1 AND VC.Cliente_Id IS NOT NULL)  OR Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TField("", " 0 )"))
@@ -782,10 +782,10 @@ Public Class TSolicitudArticulo
                 .Where(New TField("DV", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
                 .Where(New TField("DV", "Descuento_Aplica_Express"), OperadoresFiltros.Igual, New TValue(0))
                 .Where(New TField("DV", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
-                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
-                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+                .Where(New TField("DV", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
                 .Where(New TField("DV", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                 .Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
@@ -841,7 +841,7 @@ Public Class TSolicitudArticulo
                 ' Cliente_Utilidad = 20 includes it, and with Cliente_Utilidad = 25 it is still
                 ' included; with AxS_Margen2 = 15 it is left out. An article with cost 0 or less
                 ' counts as margin 100, and a tier outside 1 to 6 counts as 0.
-                .Where(Utilidad, OperadoresFiltros.MayorIgual, New TField("C", "Cliente_Utilidad"))
+                .Where(Utilidad, OperadoresFiltros.MayorOIgual, New TField("C", "Cliente_Utilidad"))
 
 
             End With
