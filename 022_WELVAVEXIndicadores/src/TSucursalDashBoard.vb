@@ -32,9 +32,9 @@ Public Class TSucursalDashBoard
             cmdGeneric.Selected(New TField("A", "Modulo_Id", "Modulo_Id"))
             cmdGeneric.Selected(New TField("A", "Menu_Id", "Menu_Id"))
             cmdGeneric.From(New TFrom("Sucursal_DashBoard", "A", True))
-            cmdGeneric.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
+            cmdGeneric.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Sucursal Then
-                cmdGeneric.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(Param.Sucursal))
+                cmdGeneric.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
             cmdGeneric.OrdenBy("A", "Suc_Id", TipoOrden.Ascendente)
             cmdGeneric.OrdenBy("A", "DashBoard_Id", TipoOrden.Ascendente)

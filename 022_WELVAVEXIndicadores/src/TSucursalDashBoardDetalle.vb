@@ -73,7 +73,7 @@ Public Class TSucursalDashBoardDetalle
             Gen.Table = "Sucursal_DashBoard_Detalle"
             ' This deletes only the row whose Detalle_Id equals Col.Id, so Col.Id must be set
             ' before calling.
-            Gen.Where(New TField("Detalle_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Id))
+            Gen.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Not Gen.Execute() Then
                 Throw New Exception(Gen.MSG_Error)
             End If
@@ -92,7 +92,7 @@ Public Class TSucursalDashBoardDetalle
             cmdGeneric.Selected(New TField("A", "Detalle_Id"))
             cmdGeneric.From(New TFrom("Sucursal_DashBoard_Detalle", "A", True))
 
-            cmdGeneric.Where(New TField("Detalle_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Id))
+            cmdGeneric.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If cmdGeneric.Open Then
                 ' When the query fails to open, _Eof and Col are left as they were. Only an
                 ' empty result resets them.
@@ -135,7 +135,7 @@ Public Class TSucursalDashBoardDetalle
 
 
             cmdGeneric.From(New TFrom("Sucursal_DashBoard_Detalle", "A", True))
-            cmdGeneric.Where(New TField("DashBoard_Id"), OperadoresFiltros.Equal, New TValue(Param.Id))
+            cmdGeneric.Where(New TField("DashBoard_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' Sorting uses the table column Detalle_Id, not the alias Id from the select list.
             cmdGeneric.OrdenBy("A", "Detalle_Id", TipoOrden.Ascendente)
             If cmdGeneric.Open Then
@@ -174,7 +174,7 @@ Public Class TSucursalDashBoardDetalle
             cmdGeneric.Selected(New TField("A", "Detalle_Fecha", "Fecha"))
 
             cmdGeneric.From(New TFrom("Sucursal_DashBoard_Detalle", "A", True))
-            cmdGeneric.Where(New TField("DashBoard_Id"), OperadoresFiltros.Equal, New TValue(Param.Id))
+            cmdGeneric.Where(New TField("DashBoard_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             If cmdGeneric.Open Then
                 If cmdGeneric.RowCount > 0 Then
                     ' Any DBNull in these columns makes its CType throw. The catch then
