@@ -43,7 +43,7 @@ namespace WELVAVEX.Comunicaciones
             }
             catch (Exception ex)
             {
-                pMensaje = ex.Message.ToString();
+                pMensaje = ex.Message;
             }
 
             return pMensaje;
@@ -96,7 +96,7 @@ namespace WELVAVEX.Comunicaciones
             }
             catch (Exception ex)
             {
-                pMensaje = ex.Message.ToString();
+                pMensaje = ex.Message;
             }
 
             return pMensaje;
@@ -161,7 +161,7 @@ namespace WELVAVEX.Comunicaciones
             }
             catch (Exception ex)
             {
-                pMensaje = ex.Message.ToString();
+                pMensaje = ex.Message;
             }
 
             return pMensaje;
