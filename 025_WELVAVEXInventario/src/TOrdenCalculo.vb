@@ -162,9 +162,9 @@ Public Class TOrdenCalculo
                 ' Prov_Id, Prov_Nombre, Orden_Consignacion and, further down, Orden_Estado are
                 ' literal values, not read from any table. Every row carries 0, an empty name, 0
                 ' and 1.
-                .Selected(New TValue(CInt(0), "Prov_Id"))
-                .Selected(New TValue(CStr(""), "Prov_Nombre"))
-                .Selected(New TValue(CInt(0), "Orden_Consignacion"))
+                .Selected(New TValue(0, "Prov_Id"))
+                .Selected(New TValue("", "Prov_Nombre"))
+                .Selected(New TValue(0, "Orden_Consignacion"))
                 .Selected(New TField("A", "Calculo_Tipo"))
                 .Selected(New TField("A", "Calculo_TC_Actual"))
                 .Selected(New TField("A", "Calculo_TC_Proyectado"))
@@ -203,7 +203,7 @@ Public Class TOrdenCalculo
                 .Selected(New TField("A", "Calculo_Fecha_Aplica"))
                 .Selected(New TField("A", "Calculo_Imprevisto"))
                 .Selected(New TField("A", "Calculo_Dist_FleteExt"))
-                .Selected(New TValue(CInt(1), "Orden_Estado"))
+                .Selected(New TValue(1, "Orden_Estado"))
                 .Selected(New TField("A", "Calculo_Otros_Gastos"))
                 .Selected(New TField("A", "Calculo_Timbres"))
                 .Selected(New TField("A", "Calculo_Inflacion"))
