@@ -19,19 +19,19 @@ Partial Public Class TConteoProducto
 
                 Dim sSql As New TUpdate(_Transaccion.Conexion)
 
-                CType(sSql, TModify).Table = "INV_Conteo_Detalle"
+                sSql.Table = "INV_Conteo_Detalle"
 
                 sSql.SetValue("Detalle_Estado", New TValue("BO"))
                 sSql.SetValue("Detalle_Existencia_Conteo", New TValue(0))
 
-                CType(sSql, TStandarQuery).Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
-                CType(sSql, TStandarQuery).Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                CType(sSql, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
-                CType(sSql, TStandarQuery).Where(New TField("Bodega_id"), Nothing, New TValue(_Cols.Bodega_id))
+                sSql.Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
+                sSql.Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
+                sSql.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                sSql.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                sSql.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                sSql.Where(New TField("Bodega_id"), Nothing, New TValue(_Cols.Bodega_id))
 
-                If CType(sSql, TModify).Execute Then
+                If sSql.Execute Then
                     ' The result of this batch removal is not checked, so True is returned once
                     ' the detail update succeeds.
                     Eliminar_Conteo_Detalle_Lote(pArticulo_Id)
@@ -65,13 +65,13 @@ Partial Public Class TConteoProducto
                 If pEfecto = "Sumar" Then
                     'Se requiere la cantidad actual
                     sQuery.Selected(New TField("Detalle_Existencia_Conteo"))
-                    CType(sQuery, TStandarQuery).From(New TFrom("INV_Conteo_Detalle", True))
+                    sQuery.From(New TFrom("INV_Conteo_Detalle", True))
 
-                    CType(sQuery, TStandarQuery).Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                    CType(sQuery, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                    sQuery.Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
+                    sQuery.Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
+                    sQuery.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                    sQuery.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                    sQuery.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
 
                     If sQuery.Open Then
                         If sQuery.RowCount > 0 Then
@@ -88,19 +88,19 @@ Partial Public Class TConteoProducto
 
                 End If
 
-                CType(sSql, TModify).Table = "INV_Conteo_Detalle"
+                sSql.Table = "INV_Conteo_Detalle"
 
                 sSql.SetValue("Detalle_Existencia_Conteo", New TValue(pCantidad))
 
                 ' Unlike Borrar_Detalle, this filter has no Bodega_id, so every warehouse row of
                 ' the item in this count receives the same value.
-                CType(sSql, TStandarQuery).Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
-                CType(sSql, TStandarQuery).Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                CType(sSql, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                sSql.Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
+                sSql.Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
+                sSql.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                sSql.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                sSql.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
 
-                If CType(sSql, TModify).Execute Then
+                If sSql.Execute Then
                     Return True
                 Else
                     Save_Msg(Me, sSql.MSG_Error, "Conteo_WebUpdate")
@@ -129,18 +129,18 @@ Partial Public Class TConteoProducto
                     Dim sSql As New TDelete(_Transaccion.Conexion)
                     Dim sInsert As TInsert
 
-                    CType(sSql, TModify).Table = "Inv_Conteo_Detalle_Lote"
+                    sSql.Table = "Inv_Conteo_Detalle_Lote"
 
-                    CType(sSql, TStandarQuery).Where(New TField("Emp_Id"), Nothing, New TValue(_Cols.Emp_id))
-                    CType(sSql, TStandarQuery).Where(New TField("Suc_Id"), Nothing, New TValue(_Cols.Suc_id))
-                    CType(sSql, TStandarQuery).Where(New TField("Bodega_Id"), Nothing, New TValue(_Cols.Bodega_id))
-                    CType(sSql, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                    CType(sSql, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                    CType(sSql, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                    sSql.Where(New TField("Emp_Id"), Nothing, New TValue(_Cols.Emp_id))
+                    sSql.Where(New TField("Suc_Id"), Nothing, New TValue(_Cols.Suc_id))
+                    sSql.Where(New TField("Bodega_Id"), Nothing, New TValue(_Cols.Bodega_id))
+                    sSql.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                    sSql.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                    sSql.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
 
                     ' The delete runs even when the matrix has no rows, which leaves the item with
                     ' no batch rows.
-                    If CType(sSql, TModify).Execute Then
+                    If sSql.Execute Then
 
                         sInsert = New TInsert(_Transaccion.Conexion)
 
@@ -149,7 +149,7 @@ Partial Public Class TConteoProducto
                         ' item.
                         For Each mDr As DataRow In _Data.Tables("DataMatrix").Rows
                             sInsert.Clear()
-                            CType(sInsert, TModify).Table = "Inv_Conteo_Detalle_Lote"
+                            sInsert.Table = "Inv_Conteo_Detalle_Lote"
                             sInsert.Into("Emp_Id", New TValue(_Cols.Emp_id))
                             sInsert.Into("Suc_id", New TValue(_Cols.Suc_id))
                             sInsert.Into("Bodega_id", New TValue(_Cols.Bodega_id))
@@ -172,7 +172,7 @@ Partial Public Class TConteoProducto
                             sInsert.Into("Usuario_Id", New TValue(pUsuarioId))
                             sInsert.Into("Fecha_Actualizacion", New TValue(Now))
 
-                            If CType(sInsert, TModify).Execute = False Then
+                            If sInsert.Execute = False Then
                                 ' The first failing insert stops the loop, and the message carries
                                 ' the SQL text.
                                 Throw New Exception("Conteo_ActualizaDetalle_LoteTF " & sInsert.MSG_Error & " " & sInsert.SQL)
@@ -210,13 +210,13 @@ Partial Public Class TConteoProducto
                 If pEfecto = "Sumar" Then
                     'Se requiere la cantidad actual
                     sQuery.Selected(New TField("Detalle_Existencia_Conteo"))
-                    CType(sQuery, TStandarQuery).From(New TFrom("INV_Conteo_Detalle", True))
+                    sQuery.From(New TFrom("INV_Conteo_Detalle", True))
 
-                    CType(sQuery, TStandarQuery).Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                    CType(sQuery, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                    CType(sQuery, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                    sQuery.Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
+                    sQuery.Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
+                    sQuery.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                    sQuery.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                    sQuery.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
 
                     If sQuery.Open Then
                         If sQuery.RowCount > 0 Then
@@ -244,17 +244,17 @@ Partial Public Class TConteoProducto
                 End If
 
 
-                CType(sSql, TModify).Table = "INV_Conteo_Detalle"
+                sSql.Table = "INV_Conteo_Detalle"
 
                 sSql.SetValue("Detalle_Existencia_Conteo", New TValue(pCantidad))
 
-                CType(sSql, TStandarQuery).Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
-                CType(sSql, TStandarQuery).Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
-                CType(sSql, TStandarQuery).Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
-                CType(sSql, TStandarQuery).Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
+                sSql.Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
+                sSql.Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
+                sSql.Where(New TField("Conteo_id"), Nothing, New TValue(_Cols.Conteo_id))
+                sSql.Where(New TField("Conteo_Tipo"), Nothing, New TValue(_Cols.Tipo))
+                sSql.Where(New TField("Articulo_id"), Nothing, New TValue(pArticulo_Id))
 
-                If CType(sSql, TModify).Execute Then
+                If sSql.Execute Then
                     Return True
                 Else
                     ' The message tag is "Conteo_WebUpdate" here as well, so logged errors do not

@@ -52,29 +52,29 @@ Partial Public Class TConteoProducto
             Query.Selected(New TField("B", "Articulo_Dias_Vence"))
             Query.Selected(New TField("A", "Detalle_Estado"))
 
-            CType(Query, TStandarQuery).From(New TFrom("INV_Conteo_Detalle", "A", True))
-            CType(Query, TStandarQuery).From(JoinImagenes)
-            CType(Query, TStandarQuery).From(JoinPosicion)
+            Query.From(New TFrom("INV_Conteo_Detalle", "A", True))
+            Query.From(JoinImagenes)
+            Query.From(JoinPosicion)
             ' Articulo_Info is joined only through the Where conditions below. Count lines whose
             ' item has no info row are therefore left out.
-            CType(Query, TStandarQuery).From(New TFrom("Articulo_Info", "B", True))
+            Query.From(New TFrom("Articulo_Info", "B", True))
 
-            CType(Query, TStandarQuery).Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_id"))
-            CType(Query, TStandarQuery).Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_id"))
+            Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
 
-            CType(Query, TStandarQuery).Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("A", "Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
+            Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
 
             ' A Bodega_id of 0 means no warehouse filter, so lines from every warehouse of the
             ' branch are returned.
             If _Cols.Bodega_id <> 0 Then
-                CType(Query, TStandarQuery).Where(New TField("A", "Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
+                Query.Where(New TField("A", "Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
             End If
 
             ' Lines in state "BO" are never returned.
-            CType(Query, TStandarQuery).Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.DIFERENTE, New TValue("BO"))
+            Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.DIFERENTE, New TValue("BO"))
 
             If Query.Open Then
                 _Eof = False
@@ -119,9 +119,9 @@ Partial Public Class TConteoProducto
 
         Query.Selected(New TField("A", "Articulo_Id"))
 
-        CType(Query, TStandarQuery).From(New TFrom("Articulo_Equivalente", "A", True))
-        CType(Query, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(empresa))
-        CType(Query, TStandarQuery).Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.IGUAL, New TValue(articulo))
+        Query.From(New TFrom("Articulo_Equivalente", "A", True))
+        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(empresa))
+        Query.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.IGUAL, New TValue(articulo))
 
         If Query.Open Then
             If Query.Data.Rows.Count > 0 Then
@@ -149,19 +149,19 @@ Partial Public Class TConteoProducto
             Query.Selected(New TField("A", "Articulo_id"))
             Query.Selected(New TField("B", "Articulo_Nombre"))
 
-            CType(Query, TStandarQuery).From(New TFrom("INV_Conteo_Detalle", "A", True))
-            CType(Query, TStandarQuery).From(New TFrom("Articulo_Info", "B", True))
+            Query.From(New TFrom("INV_Conteo_Detalle", "A", True))
+            Query.From(New TFrom("Articulo_Info", "B", True))
 
-            CType(Query, TStandarQuery).Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_id"))
-            CType(Query, TStandarQuery).Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_id"))
+            Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
 
-            CType(Query, TStandarQuery).Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("A", "Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
+            Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
 
-            CType(Query, TStandarQuery).WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
-            CType(Query, TStandarQuery).WhereOR(New TField("B", "Articulo_Id"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
+            Query.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
+            Query.WhereOR(New TField("B", "Articulo_Id"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
 
             Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascending)
 
@@ -224,11 +224,11 @@ Partial Public Class TConteoProducto
         Dim Query As New TQuery(_Transaccion.Conexion)
 
         Query.Selected(New TMax(New TField("A", "Conteo_id"), "Maximo"))
-        CType(Query, TStandarQuery).From(New TFrom("Inv_Conteo_Encabezado", "A", True))
-        CType(Query, TStandarQuery).Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
-        CType(Query, TStandarQuery).Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
-        CType(Query, TStandarQuery).Where(New TField("A", "Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
-        CType(Query, TStandarQuery).Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
+        Query.From(New TFrom("Inv_Conteo_Encabezado", "A", True))
+        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+        Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
+        Query.Where(New TField("A", "Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
+        Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
 
 
         If Query.Open Then
@@ -256,11 +256,11 @@ Partial Public Class TConteoProducto
             Query = New TDelete(_Transaccion.Conexion())
             Query.Table = "INV_Conteo_Encabezado"
 
-            CType(Query, TStandarQuery).Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
-            CType(Query, TStandarQuery).Where(New TField("Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
-            CType(Query, TStandarQuery).Where(New TField("Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
-            CType(Query, TStandarQuery).Where(New TField("Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
-            CType(Query, TStandarQuery).Where(New TField("Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
+            Query.Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
+            Query.Where(New TField("Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
+            Query.Where(New TField("Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
 
             If Query.Execute Then
                 Return True
@@ -285,11 +285,11 @@ Partial Public Class TConteoProducto
             Query = New TDelete(_Transaccion.Conexion())
             Query.Table = "INV_Conteo_Detalle"
 
-            CType(Query, TStandarQuery).Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
-            CType(Query, TStandarQuery).Where(New TField("Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
-            CType(Query, TStandarQuery).Where(New TField("Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
-            CType(Query, TStandarQuery).Where(New TField("Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
-            CType(Query, TStandarQuery).Where(New TField("Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
+            Query.Where(New TField("Emp_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("Suc_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("Bodega_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Bodega_id))
+            Query.Where(New TField("Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
+            Query.Where(New TField("Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
 
             If Query.Execute Then
                 Return True
@@ -332,12 +332,12 @@ Partial Public Class TConteoProducto
             Dim Query As New TQuery(_Transaccion.Conexion)
 
             Query.Selected(New TField("A", "Articulo_Id"))
-            CType(Query, TStandarQuery).From(New TFrom("Articulo_Equivalente", "A", True))
+            Query.From(New TFrom("Articulo_Equivalente", "A", True))
 
             ' Emp_Id is not qualified with the "A" alias here; Articulo_Equivalente is the only
             ' table in the query.
-            CType(Query, TStandarQuery).Where(New TField("Emp_Id"), OperadoresFiltros.IGUAL, New TValue(pEmp_id))
-            CType(Query, TStandarQuery).Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.IGUAL, New TValue(pArt_id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.IGUAL, New TValue(pEmp_id))
+            Query.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.IGUAL, New TValue(pArt_id))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then

@@ -281,7 +281,7 @@ Partial Public Class TOrdenLocal
                     ' Detalle_Id numbers the taxes 1, 2, 3 and so on, and restarts at 1 on every
                     ' call.
                     Dim i As Integer = 1
-                    For Each Registro As DataRow In CType(Query, TSql).Data.Rows
+                    For Each Registro As DataRow In Query.Data.Rows
                         Fila_Impuesto_Articulo = pImpuestos.NewRow()
                         With pPedidoWeb.Col
                             Fila_Impuesto_Articulo("Emp_Id") = .Emp_Id
@@ -301,8 +301,8 @@ Partial Public Class TOrdenLocal
                 Return True
             Else
                 ' A failed open here is also logged, tagged with this method's name.
-                Metodos.Save_Msg(Me, CType(Query, TSql).MSG_Error, "Llenar_Detalle_Impuestos")
-                _MsgError = CType(Query, TSql).MSG_Error
+                Metodos.Save_Msg(Me, Query.MSG_Error, "Llenar_Detalle_Impuestos")
+                _MsgError = Query.MSG_Error
                 Return False
             End If
         Catch ex As Exception

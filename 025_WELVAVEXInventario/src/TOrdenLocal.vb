@@ -280,9 +280,9 @@ Partial Public Class TOrdenLocal
                 _Transaccion.Commit()
                 Return True
             Else
-                Call Save_Msg(Me, CType(v_Delete_Encabezado, TSql).MSG_Error, "Remove")
+                Call Save_Msg(Me, v_Delete_Encabezado.MSG_Error, "Remove")
                 _Transaccion.RollBack()
-                _MsgError = CType(v_Delete_Encabezado, TSql).MSG_Error
+                _MsgError = v_Delete_Encabezado.MSG_Error
                 Return False
             End If
         Catch objException As Exception
