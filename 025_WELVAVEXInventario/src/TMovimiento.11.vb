@@ -187,7 +187,7 @@ Partial Public Class TMovimiento
                 Dim Item As Integer = 1
                 Dim Vence As Date
                 For Each Dr In Me._Data.Tables("DataMatrix").Rows
-                    If _Cols.Tipo_Ajuste = 3 Then
+                    If _Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado Then
                         ' For type 3 the stock check only logs a message. The row is still posted.
                         If Not Existe_Existencias_Articulo_Lote(Dr("Articulo_Id").ToString(), Dr("Lote").ToString(), Double.Parse(Dr("Cantidad").ToString())) Then
                             Metodos.Save_Msg(Me, "No se puede registrar una salida de un artículo que no tenga existencias", "Insertar_Articulo_Lote")

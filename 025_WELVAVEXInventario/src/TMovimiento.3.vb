@@ -245,7 +245,7 @@ Partial Public Class TMovimiento
 
                 ' Orden_Id is not read from the header row. It must already be set on _Cols
                 ' before the call.
-                If _Cols.Tipo_Ajuste = 3 And _Cols.Orden_Id > 0 Then
+                If _Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado And _Cols.Orden_Id > 0 Then
                     msgerror = ValidaEstadoOrdenExpress()
 
                     If msgerror <> "" Then
@@ -274,7 +274,7 @@ Partial Public Class TMovimiento
 
                 'Todo pais que requiera interbodega debe generar un CAI (control administrativo de inventario) que se genera automaticamente
 
-                If _Cols.Tipo_Ajuste = 3 And (_Cols.Suc_Id <> _Cols.Suc_Destino) Then
+                If _Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado And (_Cols.Suc_Id <> _Cols.Suc_Destino) Then
 
 
                     ' Only the HN country format with Genera_CAI on the origin branch
@@ -358,7 +358,7 @@ Partial Public Class TMovimiento
 
                 'Si el movimiento es tipo de recepcion se actuliza el detalle recibido y el encabezado
                 'Se valida el tipo de ajuste para actualizar la cola
-                If _Cols.Estado_Interfaz = "PE" Or (_Cols.Tipo_Ajuste = 3 And _Cols.Orden_Id > 0) Then
+                If _Cols.Estado_Interfaz = "PE" Or (_Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado And _Cols.Orden_Id > 0) Then
 
                     ' Automatic reception runs for "PE" movements and for type 3 with an
                     ' order. The interface queue record is written only for "PE". Detail, lots

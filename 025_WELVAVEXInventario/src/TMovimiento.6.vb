@@ -233,7 +233,7 @@ Partial Public Class TMovimiento
     ''' </summary>
     Private Function ValidaMovimientoExpress() As Boolean
         Try
-            If _Cols.Tipo_Ajuste = 3 And _Cols.Orden_Id > 0 Then
+            If _Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado And _Cols.Orden_Id > 0 Then
 
                 Dim parametro = New Welvavex.Parametros.TParametrosEmpresa(_Transaccion.Conexion)
                 ' The comparison is exact, so any value other than "SI" leaves the check off and

@@ -248,7 +248,7 @@ Partial Public Class TMovimiento
                     ' Adjustment type 3 compares this warehouse's lot balance with the row
                     ' quantity. When stock is short, only a message is recorded: the row below is
                     ' still inserted and the loop continues.
-                    If _Cols.Tipo_Ajuste = 3 Then
+                    If _Cols.Tipo_Ajuste = TTipoAjusteInventario.Traslado Then
                         If Not Existe_Existencias_Articulo_Lote(dr_Art("Articulo_Id").ToString, sLote_Numero, nCantidad) Then
                             Save_Msg(Me, "No se puede registrar una salida de un artículo que no tenga existencias", "Insertar_Articulo_Lote")
                         End If
