@@ -101,7 +101,7 @@ Public Class TFacturaPendiente
         Dim oReg As New WELVAVEX.AccesoTablas.TRegDataSet
 
         Try
-            Dim Estados_Factura_Afectan As String = CStr(1) & "," & CStr(4)
+            Dim Estados_Factura_Afectan As String = CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)
             ' Pendiente is Detalle_Cantidad minus Detalle_Entregado. For example, 10 sold and 4
             ' delivered gives 6.
             Dim Exp As New TExpOperation(New TField("Detalle_Cantidad"), OperacionExp.Resta, New TField("Detalle_Entregado"), "Pendiente")
@@ -647,7 +647,7 @@ Public Class TFacturaPendiente
         Dim pDatos As DataTable = Nothing
 
         Try
-            Dim Estados_Factura_Afectan As String = CStr(1) & "," & CStr(4)
+            Dim Estados_Factura_Afectan As String = CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)
 
             oData = New TQuery(_Transaccion.Conexion)
 
@@ -746,7 +746,7 @@ Public Class TFacturaPendiente
 
         Try
             Dim odt As New DataTable
-            Dim Estados_Factura_Afectan As String = CStr(1) & "," & CStr(4)
+            Dim Estados_Factura_Afectan As String = CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)
 
             oData = New TQuery(_Transaccion.Conexion)
 
