@@ -48,21 +48,21 @@ Partial Public Class TOrdenLocal
                 Q_TEMP.Selected(New TSum(New TField("Detalle_Cantidad_Conteo"), "Detalle_Cantidad_Conteo"))
                 Q_TEMP.From(New TFrom("INV_Conteo_Entrada_Detalle", True))
 
-                Q_TEMP.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                Q_TEMP.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                Q_TEMP.Where(New TField("Conteo_Tipo"), 0, New TValue(_Cols.Tipo))
-                Q_TEMP.Where(New TField("Detalle_Estado"), 1, New TValue("BO"))
+                Q_TEMP.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Q_TEMP.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                Q_TEMP.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+                Q_TEMP.Where(New TField("Detalle_Estado"), OperadoresFiltros.Diferente, New TValue("BO"))
                 ' Counts are keyed by Pedido_Id when it is positive, otherwise by Orden_Id. The
                 ' same rule is repeated in Q_TEMP2 and in the name subquery, so all three must
                 ' change together.
                 If (_Cols.Pedido_Id > 0) Then
-                    Q_TEMP.Where(New TField("conteo_documento"), 0, New TValue(_Cols.Pedido_Id))
+                    Q_TEMP.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
                 Else
-                    Q_TEMP.Where(New TField("conteo_documento"), 0, New TValue(_Cols.Orden_Id))
+                    Q_TEMP.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
                 End If
 
                 ' Only the counts gathered into Ids_Conteo_IN are summed.
-                Q_TEMP.Where(New TField("conteo_id"), 7, New TConjunto(Ids_Conteo_IN))
+                Q_TEMP.Where(New TField("conteo_id"), OperadoresFiltros.En, New TConjunto(Ids_Conteo_IN))
                 ' Grouping by every non-summed column gives one row per item and document. For
                 ' example, two counts of 3 and 2 for the same item become one row of 5.
                 Q_TEMP.GroupBy("", "Emp_Id")
@@ -74,34 +74,34 @@ Partial Public Class TOrdenLocal
                 ' then turns a missing count into 0.
                 Dim J_TEMP As New TJoin(TTipoJoin.LeftJoin, Q_TEMP, "B")
 
-                J_TEMP.Where(New TField("A", "Articulo_Id"), 0, New TField("B", "Articulo_id"))
+                J_TEMP.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' J1, J2, J4 and J5 refer to "temp", the alias given to the union in Q1's FROM.
                 ' They are attached to Q1, not to Q.
                 Dim J1 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B", True)
-                J1.Where(New TField("temp", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                J1.Where(New TField("temp", "Articulo_Id"), 0, New TField("B", "Articulo_id"))
+                J1.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                J1.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' J5 joins on B.Casa_Id, so J1, which brings in B, must be added to Q1 before J5.
                 Dim J5 As New TJoin(TTipoJoin.LeftJoin, "Casa", "F", True)
-                J5.Where(New TField("B", "Emp_Id"), 0, New TField("F", "Emp_Id"))
-                J5.Where(New TField("B", "Casa_Id"), 0, New TField("F", "Casa_Id"))
+                J5.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+                J5.Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TField("F", "Casa_Id"))
 
                 Dim J2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_X_Proveedor_Agencia", "C", True)
-                J2.Where(New TField("temp", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-                J2.Where(New TField("temp", "Articulo_Id"), 0, New TField("C", "Articulo_id"))
+                J2.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                J2.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
                 ' The header's agency and supplier are taken from the first "Encabezado" row. If
                 ' that table is absent or empty, this throws, and the method returns False.
-                J2.Where(New TField("C", "Agencia_Id"), 0, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
-                J2.Where(New TField("C", "Prov_Id"), 0, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
+                J2.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
+                J2.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
 
                 Dim J4 As New TJoin(TTipoJoin.LeftJoin, "Articulo_X_Bodega", "E", True)
-                J4.Where(New TField("temp", "Emp_Id"), 0, New TField("E", "Emp_Id"))
-                J4.Where(New TField("temp", "Suc_Id"), 0, New TField("E", "Suc_Id"))
-                J4.Where(New TField("temp", "Articulo_Id"), 0, New TField("E", "Articulo_Id"))
+                J4.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                J4.Where(New TField("temp", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+                J4.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
                 ' The warehouse filter sits inside the left join, so items with no record for this
                 ' warehouse are kept. Their last-purchase columns get the ISNULL defaults in Q1.
-                J4.Where(New TField("E", "Bodega_Id"), 0, New TValue(_Cols.Bodega_Id))
+                J4.Where(New TField("E", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
                 Dim Q As New TQuery(_Transaccion.Conexion)
                 Q.Selected(New TField("A", "Emp_Id"))
@@ -151,9 +151,9 @@ Partial Public Class TOrdenLocal
                 Q.From(New TFrom("Orden_Local_Detalle", "A", True))
                 Q.From(J_TEMP)
 
-                Q.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                Q.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                Q.Where(New TField("A", "Orden_Id"), 0, New TValue(_Cols.Orden_Id))
+                Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                Q.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
 
 
                 '                TABLA JOIN PRODUTOS PRINCIPAL
@@ -168,18 +168,18 @@ Partial Public Class TOrdenLocal
                 Q_TEMP2.Selected(New TValue("'no definido'", "Articulo_Nombre"))
                 Q_TEMP2.From(New TFrom("INV_Conteo_Entrada_Detalle", True))
 
-                Q_TEMP2.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                Q_TEMP2.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                Q_TEMP2.Where(New TField("Conteo_Tipo"), 0, New TValue(_Cols.Tipo))
-                Q_TEMP2.Where(New TField("Detalle_Estado"), 1, New TValue("BO"))
+                Q_TEMP2.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Q_TEMP2.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                Q_TEMP2.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+                Q_TEMP2.Where(New TField("Detalle_Estado"), OperadoresFiltros.Diferente, New TValue("BO"))
 
                 If (_Cols.Pedido_Id > 0) Then
-                    Q_TEMP2.Where(New TField("conteo_documento"), 0, New TValue(_Cols.Pedido_Id))
+                    Q_TEMP2.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
                 Else
-                    Q_TEMP2.Where(New TField("conteo_documento"), 0, New TValue(_Cols.Orden_Id))
+                    Q_TEMP2.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
                 End If
 
-                Q_TEMP2.Where(New TField("conteo_id"), 7, New TConjunto(Ids_Conteo_IN))
+                Q_TEMP2.Where(New TField("conteo_id"), OperadoresFiltros.En, New TConjunto(Ids_Conteo_IN))
                 Q_TEMP2.GroupBy("", "Emp_Id")
                 Q_TEMP2.GroupBy("", "Suc_id")
                 Q_TEMP2.GroupBy("", "Articulo_Id")
@@ -189,10 +189,10 @@ Partial Public Class TOrdenLocal
                 ' condition, so an item found only on another order still comes out unmatched
                 ' here.
                 Dim J_TEMP2 As New TJoin(TTipoJoin.RightJoin, Q_TEMP2, "B")
-                J_TEMP2.Where(New TField("A", "Articulo_Id"), 0, New TField("B", "Articulo_id"))
-                J_TEMP2.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                J_TEMP2.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                J_TEMP2.Where(New TField("A", "Orden_Id"), 0, New TValue(_Cols.Orden_Id))
+                J_TEMP2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+                J_TEMP2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                J_TEMP2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                J_TEMP2.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
 
                 '                TABLA DE  NODIFICACIOES POR detalle que no estan en fisica
                 Dim Q_TEMP3 As New TQuery(_Transaccion.Conexion)
@@ -442,26 +442,26 @@ Partial Public Class TOrdenLocal
                 Q1.From(New TFrom("Articulo_X_Bodega", "E", True))
                 Q1.From(New TFrom("Casa", "F", True))
 
-                Q1.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                Q1.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                Q1.Where(New TField("A", "Orden_Id"), 0, New TValue(_Cols.Orden_Id))
+                Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                Q1.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
 
-                Q1.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-                Q1.Where(New TField("B", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+                Q1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Q1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Q1.Where(New TField("C", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-                Q1.Where(New TField("C", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+                Q1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Q1.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 ' The header's first row must exist here too, as in the counted path.
-                Q1.Where(New TField("C", "Agencia_Id"), 0, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
-                Q1.Where(New TField("C", "Prov_Id"), 0, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
+                Q1.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
+                Q1.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
 
-                Q1.Where(New TField("E", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-                Q1.Where(New TField("E", "Suc_Id"), 0, New TField("A", "Suc_Id"))
-                Q1.Where(New TField("E", "Bodega_Id"), 0, New TValue(_Cols.Bodega_Id))
-                Q1.Where(New TField("E", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+                Q1.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Q1.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+                Q1.Where(New TField("E", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+                Q1.Where(New TField("E", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Q1.Where(New TField("F", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                Q1.Where(New TField("F", "Casa_Id"), 0, New TField("B", "Casa_Id"))
+                Q1.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                Q1.Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("B", "Casa_Id"))
 
                 If Q1.Open Then
                     If Q1.Data.Rows.Count > 0 Then

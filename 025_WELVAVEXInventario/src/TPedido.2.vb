@@ -46,16 +46,16 @@ Partial Public Class TPedido
 
                 .From(New TFrom("Pedido_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
                 Select Case Param.TipoFiltro
 
                     Case TParam.Pedido
-                        .Where(New TField("A", "Pedido_Id"), 0, New TValue(_Cols.Pedido_Id))
+                        .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
 
                     Case TParam.Estado
-                        .Where(New TField("A", "Pedido_Estado"), 0, New TValue(_Cols.Estado))
+                        .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Estado))
                 End Select
 
             End With
@@ -106,17 +106,17 @@ Partial Public Class TPedido
 
                 .From(New TFrom("INV_Conteo_Entrada_Encabezado", "D", True))
 
-                .Where(New TField("D", "Conteo_Tipo"), 0, New TValue(pParam.TipoConteo))
-                .Where(New TField("D", "Conteo_estado"), 0, New TValue("GU"))
+                .Where(New TField("D", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(pParam.TipoConteo))
+                .Where(New TField("D", "Conteo_estado"), OperadoresFiltros.Igual, New TValue("GU"))
 
                 .GroupBy("D", "Conteo_Documento")
                 .GroupBy("D", "Suc_id")
                 .GroupBy("D", "Emp_Id")
 
                 _JConteos = New TJoin(TTipoJoin.LeftOuter, _Qry, "C")
-                _JConteos.Where(New TField("C", "Emp_id"), 0, New TField("A", "Emp_Id"))
-                _JConteos.Where(New TField("C", "Suc_id"), 0, New TField("A", "Suc_Id"))
-                _JConteos.Where(New TField("C", "Conteo_Documento"), 0, New TField("A", "Pedido_Id"))
+                _JConteos.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                _JConteos.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+                _JConteos.Where(New TField("C", "Conteo_Documento"), OperadoresFiltros.Igual, New TField("A", "Pedido_Id"))
 
 
                 _Conteos = New TQuery(_Transaccion.Conexion)
@@ -139,33 +139,33 @@ Partial Public Class TPedido
                     .From(New TFrom("Bodega", "B", True))
                     .From(New TFrom("Sucursal", "S", True))
 
-                    .Where(New TField("A", "Emp_Id"), 0, New TValue(pParam.Empresa))
-                    .Where(New TField("A", "Suc_Id"), 0, New TValue(pParam.Sucursal))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                    .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 
                     ' Estado "TO" means every state. Any other value keeps orders in that state or
                     ' in "PR".
                     If pParam.Estado <> "TO" Then
 
-                        .WhereOR(New TField("A", "Pedido_Estado"), 0, New TValue(pParam.Estado))
-                        .WhereOR(New TField("A", "Pedido_Estado"), 0, New TValue("PR"))
+                        .WhereOR(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
+                        .WhereOR(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("PR"))
 
                     End If
 
                     ' A CEDI of 0 means no CEDI filter.
                     If pParam.CEDI <> 0 Then
-                        .Where(New TField("A", "CEDI_Id"), 0, New TValue(pParam.CEDI))
+                        .Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(pParam.CEDI))
                     End If
 
                     ' Bodega and Sucursal are matched on the order's Cedi_Id, not its Suc_Id, so
                     ' the warehouse and CEDI_Nombre come from the distribution centre. These
                     ' conditions sit in the WHERE, so orders with no matching warehouse or branch
                     ' row are dropped.
-                    .Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-                    .Where(New TField("B", "Suc_Id"), 0, New TField("A", "Cedi_Id"))
-                    .Where(New TField("S", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-                    .Where(New TField("S", "Suc_Id"), 0, New TField("A", "Cedi_Id"))
+                    .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
+                    .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
 
-                    .Where(New TField("B", "Bodega_Id"), 0, New TField("A", "Bodega_Cedi"))
+                    .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Cedi"))
 
                     .OrdenBy("A", "Pedido_Id")
 
@@ -465,10 +465,10 @@ myError:
 
                 .From(New TFrom("Pedido_Encabezado", "A", True))
 
-                .Where(New TField("A", "Pedido_Estado"), 0, New TValue("AP"))
+                .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
 
-                .Where(New TField("A", "Emp_id"), 0, New TValue(Col.Emp_Id))
-                .Where(New TField("A", "CEDI_Id"), 0, New TValue(Col.CEDI_Id))
+                .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+                .Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(Col.CEDI_Id))
 
             End With
 
