@@ -56,7 +56,7 @@ Public Class TRecursoUso
             mSQL.SetValue("Fec_Ult_Actualizacion", New TValue(_Cols.Ult_Actualizacion))
             ' Only the row whose Uso_id matches _Cols.Uso_id is changed, so that key must be set
             ' first.
-            mSQL.Where(New TField("Uso_id"), 0, New TValue(_Cols.Uso_id))
+            mSQL.Where(New TField("Uso_id"), OperadoresFiltros.Igual, New TValue(_Cols.Uso_id))
             If mSQL.Execute Then
                 Return True
             Else
@@ -76,7 +76,7 @@ Public Class TRecursoUso
         Try
             Dim mSQL As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             mSQL.Table = "Recurso_Uso"
-            mSQL.Where(New TField("Uso_id"), 0, New TValue(_Cols.Uso_id))
+            mSQL.Where(New TField("Uso_id"), OperadoresFiltros.Igual, New TValue(_Cols.Uso_id))
             If mSQL.Execute Then
                 Return True
             Else
@@ -98,7 +98,7 @@ Public Class TRecursoUso
             mSQL.Selected(New TField("A", "Uso_Nombre"))
             mSQL.Selected(New TField("A", "Fec_Ult_Actualizacion"))
             mSQL.From(New TFrom("Recurso_Uso", "A", True))
-            mSQL.Where(New TField("A", "Uso_id"), 0, New TValue(_Cols.Uso_id))
+            mSQL.Where(New TField("A", "Uso_id"), OperadoresFiltros.Igual, New TValue(_Cols.Uso_id))
 
             If mSQL.Open Then
                 ' Record_Load reads row 0, so it may only run when at least one row came back.
@@ -141,17 +141,17 @@ Public Class TRecursoUso
 
             ' Any other filter type adds no condition, and every use is listed.
             If Param.TipoFiltro = TParam.Codigo Then
-                mSQL.Where(New TField("A", "Uso_id"), 0, New TValue(Param.Id))
+                mSQL.Where(New TField("A", "Uso_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                mSQL.Where(New TField("A", "Uso_Nombre"), 0, New TValue(Param.Nombre))
+                mSQL.Where(New TField("A", "Uso_Nombre"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Recurso_Permitido Then
 
                 ' Adds relation table B joined on Uso_id, keeping only uses linked to the given
                 ' company and resource.
                 mSQL.From(New TFrom("Recurso_Uso_Relacion", "B", True))
-                mSQL.Where(New TField("B", "Uso_id"), 0, New TField("A", "Uso_id"))
-                mSQL.Where(New TField("B", "Emp_id"), 0, New TValue(Param.Empresa))
-                mSQL.Where(New TField("B", "Recurso_id"), 0, New TValue(Param.Recurso))
+                mSQL.Where(New TField("B", "Uso_id"), OperadoresFiltros.Igual, New TField("A", "Uso_id"))
+                mSQL.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                mSQL.Where(New TField("B", "Recurso_id"), OperadoresFiltros.Igual, New TValue(Param.Recurso))
 
             End If
 
