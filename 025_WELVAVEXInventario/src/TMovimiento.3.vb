@@ -209,7 +209,7 @@ Partial Public Class TMovimiento
         ' so the single Catch undoes everything when this class owns the transaction.
         Try
             '12 Permite crear CAI para la interbodega
-            Dim _Cols12 As New TSucursalResolucion(_Transaccion.Conexion)
+            Dim ResolucionSucursal As New TSucursalResolucion(_Transaccion.Conexion)
 
 
             'Estado_interfaz es "NA" para los movimientos que no se van a enviar a AX, para los otros lleva "PE"
@@ -284,25 +284,25 @@ Partial Public Class TMovimiento
                             'Si la sucursal genera esta opcion debera generar el CAI
                             If ParamSucursal.Param.Genera_CAI = True Then
 
-                                _Cols12.Col.Initialize()
-                                _Cols12.Col.Emp_Id = _Cols.Emp_Id
-                                _Cols12.Col.Suc_Id = _Cols.Suc_Id
-                                _Cols12.Col.SubDoc_Tipo_Consecutivo = "NR"
+                                ResolucionSucursal.Col.Initialize()
+                                ResolucionSucursal.Col.Emp_Id = _Cols.Emp_Id
+                                ResolucionSucursal.Col.Suc_Id = _Cols.Suc_Id
+                                ResolucionSucursal.Col.SubDoc_Tipo_Consecutivo = "NR"
 
-                                If Not _Cols12.Activa_Resolucion_Sucursal() Then
+                                If Not ResolucionSucursal.Activa_Resolucion_Sucursal() Then
 
                                     ' The match is on the exact message text, so any change to
                                     ' that text in TSucursalResolucion sends this case to the
                                     ' rollback branch. In this case the transaction is
                                     ' committed, no detail has been touched yet, and False is
                                     ' returned with the message.
-                                    If _Cols12.MSG_Error = "No hay resolución pendiente para activar" Then
+                                    If ResolucionSucursal.MSG_Error = "No hay resolución pendiente para activar" Then
                                         If _IniciarTransaccion Then _Transaccion.Commit()
-                                        _MsgError = _Cols12.MSG_Error
+                                        _MsgError = ResolucionSucursal.MSG_Error
                                         Return False
 
                                     Else
-                                        Throw New Exception(_Cols12.MSG_Error)
+                                        Throw New Exception(ResolucionSucursal.MSG_Error)
                                     End If
                                 End If
                             End If
@@ -350,9 +350,9 @@ Partial Public Class TMovimiento
                 ' The type is written back to the row before the header update, which receives
                 ' this row.
                 encabezado("Mov_Tipo_Ajuste") = _Cols.Tipo_Ajuste
-                ' _Cols12.Col carries resolution data only when the HN step ran. Otherwise it
+                ' ResolucionSucursal.Col carries resolution data only when the HN step ran. Otherwise it
                 ' is the freshly created object.
-                If Not Actualizar_Encabezado(encabezado, _Cols12.Col) Then
+                If Not Actualizar_Encabezado(encabezado, ResolucionSucursal.Col) Then
                     Throw New Exception(_MsgError)
                 End If
 
