@@ -208,7 +208,7 @@ Partial Public Class TMovimiento
         ' Applies the movement in _Data table "Encabezado" row 0. Any step that fails throws,
         ' so the single Catch undoes everything when this class owns the transaction.
         Try
-            '12 Permite crear CAI para la interbodega
+            'Permite crear CAI para la interbodega
             Dim ResolucionSucursal As New TSucursalResolucion(_Transaccion.Conexion)
 
 
