@@ -31,9 +31,9 @@ Partial Public Class TCompraDirigida
             ' the same company.
             Query.From(New TFrom("Inv_Compra_Dirigida_Detalle_Desc", "A", True))
             Query.From(New TFrom("prov_def_Descuentos", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Emp_Id)))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Suc_Id)))
-            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.CDirigida_Id)))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CDirigida_Id))
             Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Query.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros.Igual, New TField("A", "DefDesc_Id"))
 
@@ -69,9 +69,9 @@ Partial Public Class TCompraDirigida
             Query.Selected(New TField("A", "Detalle_Impuesto_Porc"))
             Query.Selected(New TField("A", "Detalle_Impuesto_Monto"))
             Query.From(New TFrom("Inv_Compra_Dirigida_Detalle_Imp", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Emp_Id)))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Suc_Id)))
-            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.CDirigida_Id)))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            Query.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CDirigida_Id))
 
             If Query.Open Then
                 ' Named Impuestos so callers can find it in _Data. Id carries the tax id.
@@ -122,9 +122,9 @@ Partial Public Class TCompraDirigida
 
             Update.SetValue("CDirigida_Fecha_Entrada_Estimada", New TValue(Row("CDirigida_Fecha_Entrada_Estimada")))
 
-            Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Emp_Id)))
-            Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.Suc_Id)))
-            Update.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(CObj(Me._Cols.CDirigida_Id)))
+            Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            Update.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.CDirigida_Id))
             If Update.Execute Then
                 Return True
             Else
