@@ -849,7 +849,7 @@ Public Class TAjuste : Inherits TManagerTable
             For Each dr_Lote In _Data.Tables(3).Rows
                 ' Vence must convert to the text True or False. Any other value makes
                 ' Boolean.Parse throw, and the method then returns False.
-                If Not CBool(Boolean.Parse(dr_Lote("Vence"))) Then
+                If Not Boolean.Parse(dr_Lote("Vence")) Then
                     ' Lots that do not expire are stored with the fixed date 1900-01-01.
                     vFecha_Vencimiento = Date.Parse("1900-01-01")
                 Else
