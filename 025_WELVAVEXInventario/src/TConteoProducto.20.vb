@@ -112,18 +112,18 @@ Partial Public Class TConteoProducto
     Private Function ValidaEstado_Conteo() As String
 
         Try
-            Dim _with1 As New TQuery(_Transaccion.Conexion)
-            _with1.Selected(New TField("A", "Conteo_Estado"))
-            _with1.From(New TFrom("INV_Conteo_Encabezado", "A", True))
-            _with1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            _with1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
-            _with1.Where(New TField("A", "Conteo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-            _with1.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
-            _with1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Dim sQuery As New TQuery(_Transaccion.Conexion)
+            sQuery.Selected(New TField("A", "Conteo_Estado"))
+            sQuery.From(New TFrom("INV_Conteo_Encabezado", "A", True))
+            sQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            sQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            sQuery.Where(New TField("A", "Conteo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+            sQuery.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+            sQuery.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
 
-            If _with1.Open Then
-                If _with1.RowCount > 0 Then
-                    Return CStr(_with1.Data.Rows(0).Item("Conteo_Estado"))
+            If sQuery.Open Then
+                If sQuery.RowCount > 0 Then
+                    Return CStr(sQuery.Data.Rows(0).Item("Conteo_Estado"))
                 Else
                     Return ""
                 End If
@@ -147,32 +147,32 @@ Partial Public Class TConteoProducto
     Private Function Actualizar_ExistenciaFinal() As Boolean
         Try
 
-            Dim _with1 As New TUpdate(_Transaccion.Conexion)
-            _with1.Table = "INV_Conteo_Detalle"
-            _with1.SetValue("Detalle_Existencia_Final", New TField("A", "AxB_Existencia_Firme"))
-            _with1.SetValue("Detalle_Costo_Actual", New TField("S", "AxS_Costo_Actual"))
-            _with1.From(New TFrom("INV_Conteo_Detalle", "C", True))
+            Dim sUpdate As New TUpdate(_Transaccion.Conexion)
+            sUpdate.Table = "INV_Conteo_Detalle"
+            sUpdate.SetValue("Detalle_Existencia_Final", New TField("A", "AxB_Existencia_Firme"))
+            sUpdate.SetValue("Detalle_Costo_Actual", New TField("S", "AxS_Costo_Actual"))
+            sUpdate.From(New TFrom("INV_Conteo_Detalle", "C", True))
             ' Warehouse stock is matched on company, branch, warehouse and article.
-            _with1.From(New TFrom("Articulo_X_Bodega", "A", True))
-            _with1.From(New TFrom("Articulo_X_Sucursal", "S", True))
-            _with1.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            _with1.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
-            _with1.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
-            _with1.Where(New TField("C", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
-            _with1.Where(New TField("C", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-            _with1.Where(New TField("C", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("GU"))
-            _with1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
-            _with1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
-            _with1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TField("C", "Bodega_id"))
-            _with1.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
+            sUpdate.From(New TFrom("Articulo_X_Bodega", "A", True))
+            sUpdate.From(New TFrom("Articulo_X_Sucursal", "S", True))
+            sUpdate.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            sUpdate.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            sUpdate.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+            sUpdate.Where(New TField("C", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            sUpdate.Where(New TField("C", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+            sUpdate.Where(New TField("C", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("GU"))
+            sUpdate.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            sUpdate.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
+            sUpdate.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TField("C", "Bodega_id"))
+            sUpdate.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 
             ' Branch stock has no warehouse column, so it is matched through the warehouse row on
             ' company, branch and article.
-            _with1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
-            _with1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
-            _with1.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("S", "Articulo_id"))
+            sUpdate.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
+            sUpdate.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
+            sUpdate.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("S", "Articulo_id"))
 
-            If _with1.Execute = False Then Throw New Exception(_with1.MSG_Error)
+            If sUpdate.Execute = False Then Throw New Exception(sUpdate.MSG_Error)
 
             Return True
 
@@ -190,31 +190,31 @@ Partial Public Class TConteoProducto
     Private Function Insertar_Conteo_Detalle_Lote(ByVal pUsuarioId As Integer) As Boolean
         Try
             If _Data.Tables.Contains("DataMatrix") AndAlso _Data.Tables("DataMatrix").Rows.Count > 0 Then
-                Dim _with1 As New TInsert(_Transaccion.Conexion)
-                For Each _with3 As Data.DataRow In _Data.Tables("DataMatrix").Rows
+                Dim sInsert As New TInsert(_Transaccion.Conexion)
+                For Each Fila As Data.DataRow In _Data.Tables("DataMatrix").Rows
                     ' One insert object is reused, so it is cleared for each row to stop the
                     ' previous row's columns carrying over.
-                    _with1.Clear()
-                    _with1.Table = "Inv_Conteo_Detalle_Lote"
-                    _with1.Into("Emp_Id", New TValue(_Cols.Emp_id))
-                    _with1.Into("Suc_id", New TValue(_Cols.Suc_id))
-                    _with1.Into("Bodega_id", New TValue(_Cols.Bodega_id))
-                    _with1.Into("Conteo_Tipo", New TValue(_Cols.Tipo))
-                    _with1.Into("Conteo_id", New TValue(_Cols.Conteo_id))
-                    _with1.Into("Articulo_id", New TValue(_with3("Articulo_id")))
-                    _with1.Into("Lote_Numero", New TValue(_with3("Lote")))
-                    _with1.Into("Lote_Cantidad", New TValue(_with3("Cantidad")))
-                    _with1.Into("Lote_Vence", New TValue(_with3("Vence")))
+                    sInsert.Clear()
+                    sInsert.Table = "Inv_Conteo_Detalle_Lote"
+                    sInsert.Into("Emp_Id", New TValue(_Cols.Emp_id))
+                    sInsert.Into("Suc_id", New TValue(_Cols.Suc_id))
+                    sInsert.Into("Bodega_id", New TValue(_Cols.Bodega_id))
+                    sInsert.Into("Conteo_Tipo", New TValue(_Cols.Tipo))
+                    sInsert.Into("Conteo_id", New TValue(_Cols.Conteo_id))
+                    sInsert.Into("Articulo_id", New TValue(Fila("Articulo_id")))
+                    sInsert.Into("Lote_Numero", New TValue(Fila("Lote")))
+                    sInsert.Into("Lote_Cantidad", New TValue(Fila("Cantidad")))
+                    sInsert.Into("Lote_Vence", New TValue(Fila("Vence")))
                     ' Parsing and reformatting drops the time part and keeps only the date. Both
                     ' steps use the current culture. A null or empty value makes Date.Parse throw,
                     ' which stops the whole batch.
-                    Dim _Fecha As Date = CDate(Date.Parse(_with3("Fecha_Vencimiento").ToString).ToShortDateString)
-                    _with1.Into("Lote_Fecha_Vencimiento", New TValue(_Fecha))
-                    _with1.Into("Usuario_Id", New TValue(pUsuarioId))
-                    _with1.Into("Fecha_Actualizacion", New TValue(Now))
+                    Dim _Fecha As Date = CDate(Date.Parse(Fila("Fecha_Vencimiento").ToString).ToShortDateString)
+                    sInsert.Into("Lote_Fecha_Vencimiento", New TValue(_Fecha))
+                    sInsert.Into("Usuario_Id", New TValue(pUsuarioId))
+                    sInsert.Into("Fecha_Actualizacion", New TValue(Now))
                     ' Stops at the first failed row. Rows before it have already been executed.
-                    If _with1.Execute = False Then
-                        Throw New Exception("Insertar_Conteo_Detalle_Lote " & _with1.MSG_Error & " " & _with1.SQL)
+                    If sInsert.Execute = False Then
+                        Throw New Exception("Insertar_Conteo_Detalle_Lote " & sInsert.MSG_Error & " " & sInsert.SQL)
                     End If
                 Next
             End If
@@ -233,18 +233,18 @@ Partial Public Class TConteoProducto
     ''' </summary>
     Private Function Eliminar_Conteo_Detalle_Lote(Optional ByVal pArticulo_Id As String = "") As Boolean
         Try
-            Dim _with1 As New TDelete(_Transaccion.Conexion)
-            _with1.Table = "Inv_Conteo_Detalle_Lote"
-            _with1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            _with1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
-            _with1.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
-            _with1.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
-            _with1.Where(New TField("Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+            Dim sDelete As New TDelete(_Transaccion.Conexion)
+            sDelete.Table = "Inv_Conteo_Detalle_Lote"
+            sDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            sDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            sDelete.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+            sDelete.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            sDelete.Where(New TField("Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
             If pArticulo_Id <> "" Then
-                _with1.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
+                sDelete.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             End If
-            If _with1.Execute = False Then
-                Throw New Exception("Eliminar_Conteo_Detalle_Lote " & _with1.MSG_Error & " " & _with1.SQL)
+            If sDelete.Execute = False Then
+                Throw New Exception("Eliminar_Conteo_Detalle_Lote " & sDelete.MSG_Error & " " & sDelete.SQL)
             End If
 
             Return True
@@ -259,27 +259,27 @@ Partial Public Class TConteoProducto
 
     Private Function Consultar_Conteo_Detalle_Lote() As Data.DataTable
         Try
-            Dim _with1 As New TQuery(_Transaccion.Conexion)
-            _with1.Selected(New TField("A", "Articulo_id"))
+            Dim sQuery As New TQuery(_Transaccion.Conexion)
+            sQuery.Selected(New TField("A", "Articulo_id"))
             ' These aliases match the DataMatrix column names read by
             ' Insertar_Conteo_Detalle_Lote, so a result can be written back in the same shape.
-            _with1.Selected(New TField("A", "Lote_Numero", "Lote"))
-            _with1.Selected(New TField("A", "Lote_Cantidad", "Cantidad"))
-            _with1.Selected(New TField("A", "Lote_Vence", "Vence"))
-            _with1.Selected(New TField("A", "Lote_Fecha_Vencimiento", "Fecha_Vencimiento"))
-            _with1.From(New TFrom("Inv_Conteo_Detalle_Lote", "A", True))
-            _with1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            _with1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
-            _with1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
-            _with1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
-            _with1.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
-            If _with1.Open Then
-                _with1.Data.TableName = "ConteoDetalleLote"
-                Return _with1.Data
+            sQuery.Selected(New TField("A", "Lote_Numero", "Lote"))
+            sQuery.Selected(New TField("A", "Lote_Cantidad", "Cantidad"))
+            sQuery.Selected(New TField("A", "Lote_Vence", "Vence"))
+            sQuery.Selected(New TField("A", "Lote_Fecha_Vencimiento", "Fecha_Vencimiento"))
+            sQuery.From(New TFrom("Inv_Conteo_Detalle_Lote", "A", True))
+            sQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            sQuery.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            sQuery.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+            sQuery.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            sQuery.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+            If sQuery.Open Then
+                sQuery.Data.TableName = "ConteoDetalleLote"
+                Return sQuery.Data
             Else
                 ' Failure is only logged, and _MsgError is left unchanged. The caller receives
                 ' Nothing in both error paths.
-                Save_Msg(Me, _with1.MSG_Error, "Consultar_Conteo_Detalle_Lote")
+                Save_Msg(Me, sQuery.MSG_Error, "Consultar_Conteo_Detalle_Lote")
                 Return Nothing
             End If
 
