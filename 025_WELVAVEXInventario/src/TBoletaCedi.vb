@@ -136,7 +136,7 @@ Public Class TBoletaCEDI
 			' one row. The type is fixed at 1.
 			If _Data.Tables.Contains("Conteos") Then
 				If _Data.Tables("Conteos").Rows.Count >= 1 Then
-					If Not Update_Conteos_Detalle(1) Then
+					If Not Update_Conteos_Detalle(TConteoEntrada.Tipo_Conteo.Cedi) Then
 						Throw New Exception(_MsgError)
 					End If
 				End If
@@ -242,7 +242,7 @@ Public Class TBoletaCEDI
 				Mod_conteo.SetValue("Documento_Aplica_Conteo", New TValue(0))
 				Mod_conteo.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 				Mod_conteo.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-				Mod_conteo.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(1))
+				Mod_conteo.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(TConteoEntrada.Tipo_Conteo.Cedi))
 				Mod_conteo.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
 				Mod_conteo.Where(New TField("", "conteo_id"), OperadoresFiltros.In, New TConjunto(lstr))
 				If Not Mod_conteo.Execute Then

@@ -121,7 +121,7 @@ Partial Public Class TBoletaLocal
             If _Pedido_Id > 0 Then
                 Up.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Pedido_Id))
 
-                pTipo = 1
+                pTipo = TConteoEntrada.Tipo_Conteo.Cedi
             Else
                 Up.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(Me._Cols.Orden_Id))
             End If

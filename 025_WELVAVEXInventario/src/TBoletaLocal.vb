@@ -80,7 +80,7 @@ Partial Public Class TBoletaLocal
             ' The approved-count update runs only when a Conteos table with at least one row was
             ' supplied.
             If _Data.Tables.Contains("Conteos") AndAlso _Data.Tables("Conteos").Rows.Count >= 1 Then
-                If Not Update_Conteos_Detalle(0) Then
+                If Not Update_Conteos_Detalle(TConteoEntrada.Tipo_Conteo.Local) Then
                     Throw New Exception(_MsgError)
                 End If
 

@@ -178,7 +178,7 @@ Partial Public Class TOrdenLocal
                                 ' CInt throws OverflowException if Orden_Id does not fit in Int32,
                                 ' and the Catch turns that into a False result.
                                 ConteoEntrada.Col.Conteo_Documento = CInt(_Cols.Orden_Id)
-                                ConteoEntrada.Col.Conteo_Tipo = 0
+                                ConteoEntrada.Col.Conteo_Tipo = TConteoEntrada.Tipo_Conteo.Local
                                 ' These columns exist only when the third-party interface is on.
                                 ' Code reading them must check that they are present.
                                 _Data.Tables("Detalle").Columns.Add(New DataColumn("Cantidad_Recibida_Conteo", Type.GetType("System.Int32")))
