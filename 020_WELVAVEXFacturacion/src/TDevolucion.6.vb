@@ -117,10 +117,10 @@ Partial Public Class TDevolucion
         If Q1.Open Then
             ' MAX over no rows gives NULL, so the first return of a till gets 1. A maximum of 41
             ' gives 42.
-            If IsDBNull(Q1.Data.Rows(0).Item("Maximo")) Then Return CType(1, Long) 'Inicia con el primer registro
+            If IsDBNull(Q1.Data.Rows(0).Item("Maximo")) Then Return 1 'Inicia con el primer registro
             Return CType(Q1.Data.Rows(0).Item("Maximo") + 1, Long)
         Else
-            Return CType(1, Long)
+            Return 1
         End If
     End Function
 End Class

@@ -137,8 +137,8 @@ Public Class TEnvioCorreo
 
                         ' These types match the templates read by Get_HTML(2) and Get_HTML(3)
                         ' below.
-                        vCorreo.TipoCuerpo = CShort("2")
-                        vCorreo.TipoSubject = CShort("3")
+                        vCorreo.TipoCuerpo = 2
+                        vCorreo.TipoSubject = 3
 
                         vCorreo.FacturaXML = Row.Item("Cola_Detalle")
                         vCorreo.pTelefono = Row.Item("Cola_Telefono")

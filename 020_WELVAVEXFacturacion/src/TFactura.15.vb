@@ -251,7 +251,7 @@ Partial Public Class TFactura
             _Transaccion.BeginTransaction()
             ' This requires an "Encabezado" table with at least one row already loaded in _Data.
             ' Only the first row is read.
-            With CType(_Data.Tables("Encabezado").Rows(0), System.Data.DataRow)
+            With _Data.Tables("Encabezado").Rows(0)
                 _Cols.Emp_Id = .Item("Emp_Id")
                 _Cols.TipoDoc_id = CType(.Item("TipoDoc_id"), TTipoDoc)
                 _Cols.Suc_Id = .Item("Suc_Id")

@@ -44,7 +44,7 @@ Partial Public Class TPreventa
             ' already hold the saved pre-sale id when this runs. Any other value is written
             ' unchanged.
             If R("Preventa_Id") = -1 Then
-              Sql.Into("Preventa_Id", New TValue(CInt(Me._Preventa_Id)))
+              Sql.Into("Preventa_Id", New TValue(Me._Preventa_Id))
             Else
               Sql.Into("Preventa_Id", New TValue(R("Preventa_Id")))
             End If

@@ -191,7 +191,7 @@ Public Class TRecibo
                     ' Clear comes first so that the query result is table 0, which Record_Load
                     ' reads.
                     Clear()
-                    _Data.Tables.Add(CType(__Query.Data, DataTable))
+                    _Data.Tables.Add(__Query.Data)
 
                     Record_Load()
 
@@ -272,7 +272,7 @@ Public Class TRecibo
                 _Eof = __Query.RowCount <= 0
 
                 Clear()
-                _Data.Tables.Add(CType(__Query.Data, DataTable))
+                _Data.Tables.Add(__Query.Data)
                 _MsgError = ""
                 ' _Cols is reset after the read, so callers must set the key values again before
                 ' calling ListKey or Exists.
