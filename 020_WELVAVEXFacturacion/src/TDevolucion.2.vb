@@ -50,7 +50,7 @@ Partial Public Class TDevolucion
                 .From(_Join_)
                 .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                 ' Only returns with document type 3 or 5 are searched, in both passes.
-                .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(3) & "," & CStr(5)))
+                .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("FA", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
                 .Where(New TField("FA", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
                 .Where(New TField("FA", "Devolucion_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
@@ -100,7 +100,7 @@ Partial Public Class TDevolucion
                             .From(New TFrom("Factura_Devolucion", "FA", True))
                             .From(_Join_2)
                             .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-                            .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(3) & "," & CStr(5)))
+                            .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                             .Where(New TField("FA", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
                             .Where(New TField("FA", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
                             .Where(New TField("FA", "Devolucion_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))

@@ -137,8 +137,8 @@ Public Class TEnvioCorreo
 
                         ' These types match the templates read by Get_HTML(2) and Get_HTML(3)
                         ' below.
-                        vCorreo.TipoCuerpo = 2
-                        vCorreo.TipoSubject = 3
+                        vCorreo.TipoCuerpo = TipoEmail.CuerpoFacturaElectronica
+                        vCorreo.TipoSubject = TipoEmail.SubjectFacturaElectronica
 
                         vCorreo.FacturaXML = Row.Item("Cola_Detalle")
                         vCorreo.pTelefono = Row.Item("Cola_Telefono")
@@ -167,9 +167,9 @@ Public Class TEnvioCorreo
                             vCorreo.MensajeError = MensajeError
                             Actualizo_Cola_Actual(vCorreo)
                         Else
-                            vCorreo.Cuerpo = Get_HTML(2)
+                            vCorreo.Cuerpo = Get_HTML(TipoEmail.CuerpoFacturaElectronica)
                             MensajeProgreso = "Genere Cuerpo"
-                            vCorreo.Subject = Get_HTML(3)
+                            vCorreo.Subject = Get_HTML(TipoEmail.SubjectFacturaElectronica)
                             MensajeProgreso = "Genere Subject"
                             vCorreo.Adjunto = New List(Of String)
                             vCorreo.AdjuntoStream = New List(Of ArchivosStream)

@@ -151,8 +151,8 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
                         FilaEmail.MensajeError = CStr(FilaTmp("Cola_MSG_Error"))
                         FilaEmail.pFactura_Tipo = CShort(FilaTmp("FacturaTipo_Id"))
                         FilaEmail.Correo_Copia = ""
-                        FilaEmail.TipoCuerpo = "2"
-                        FilaEmail.TipoSubject = "3"
+                        FilaEmail.TipoCuerpo = TipoEmail.CuerpoFacturaElectronica
+                        FilaEmail.TipoSubject = TipoEmail.SubjectFacturaElectronica
                         FilaEmail.FacturaXML = CStr(FilaTmp("Cola_Detalle"))
                         FilaEmail.pTelefono = CStr(FilaTmp("Cola_Telefono"))
 

@@ -96,7 +96,7 @@ Partial Public Class TFactura
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' The set is passed as the text "3,5". Keep it the same as in SqlD.
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(3) & "," & CStr(5)))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Distinto, New TValue(0))
 
@@ -117,7 +117,7 @@ Partial Public Class TFactura
 
                 ' These filters on B columns need a matching Factura_Devolucion row, so documents
                 ' without one are left out.
-                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(1) & "," & CStr(4)))
+                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
 
                 ' Keeps only returns whose refund is not in cash.
                 .Where(New TField("B", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
@@ -163,7 +163,7 @@ Partial Public Class TFactura
 
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(3) & "," & CStr(5)))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Distinto, New TValue(0))
 
@@ -177,7 +177,7 @@ Partial Public Class TFactura
                 .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""), OperadoresFiltros.Mayor, New TDateTOString(New TValue(Fecha), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""))
 
 
-                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(1) & "," & CStr(4)))
+                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
 
                 .Where(New TField("B", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
                 ' Orders by branch name, then by highest Id first.
