@@ -36,8 +36,8 @@ Public Class TCanton_FE
   Public Function Insert() As Boolean
     'Funcion que inserta un nuevo cantón
     Try
-      Dim bb As New TInsert(_Conexion)
-      With bb
+      Dim Ins As New TInsert(_Conexion)
+      With Ins
         .Table = "Canton"
 
         ' The duplicate check on the province and code pair runs before any value is bound, so a
@@ -70,8 +70,8 @@ Public Class TCanton_FE
 
   Public Function Modify() As Boolean
     Try
-      Dim bb As New TUpdate(_Conexion)
-      With bb
+      Dim Upd As New TUpdate(_Conexion)
+      With Upd
         .Table = "Canton"
         .SetValue("Descripcion", New TValue(_Cols.Descripcion))
         .SetValue("Fec_Actualizacion", New TField("GETDATE()"))
@@ -97,8 +97,8 @@ Public Class TCanton_FE
 
   Public Function Remove() As Boolean
     Try
-      Dim bb As New TDelete(_Conexion)
-      With bb
+      Dim Del As New TDelete(_Conexion)
+      With Del
         .Table = "Canton"
         .Where(New TField("IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
         .Where(New TField("IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
@@ -119,8 +119,8 @@ Public Class TCanton_FE
   Public Function ListKey() As Boolean
     'Funcion para traer los datos de cantón a evaluar con registros similares
     Try
-      Dim cc As New TQuery(_Conexion)
-      With cc
+      Dim Qry As New TQuery(_Conexion)
+      With Qry
         .Selected(New TField("A", "IdProvincia", "IdProvincia"))
         .Selected(New TField("A", "IdCanton", "IdCanton"))
         .Selected(New TField("A", "Descripcion", "Descripcion"))
@@ -157,8 +157,8 @@ Public Class TCanton_FE
   Public Function List(Param As ParamFilter) As Boolean
     'Funcion para listar los registros
     Try
-      Dim bb As New TQuery(_Conexion)
-      With bb
+      Dim Qry As New TQuery(_Conexion)
+      With Qry
         .Selected(New TField("A", "IdCanton", "Id"))
         .Selected(New TField("A", "Descripcion", "Descripcion"))
 
@@ -246,8 +246,8 @@ Public Class TCanton_FE
   End Sub
 
   Protected Function GetNext_Identity() As Long
-    Dim bb As New TQuery(_Conexion)
-    With bb
+    Dim Qry As New TQuery(_Conexion)
+    With Qry
       ' The code is converted to SMALLINT so the maximum is numeric, not textual. With codes 1 to
       ' 10 a text maximum gives "9" but this gives 10, so the next code is 11. A province with no
       ' districts yields NULL and gets 1, and so does a failed query.
@@ -270,8 +270,8 @@ Public Class TCanton_FE
   Private Function ExisteId() As Boolean
     'Funcion que verifica si el identificador del cantón ya existe
     Try
-      Dim ff As New TQuery(_Conexion)
-      With ff
+      Dim Qry As New TQuery(_Conexion)
+      With Qry
         .From(New TFrom("Canton", "A", True))
         .Selected(New TField("A", "IdCanton", "Id"))
 
@@ -279,7 +279,7 @@ Public Class TCanton_FE
         .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
 
         If .Open() Then
-          Return (ff.RowCount > 0)
+          Return (Qry.RowCount > 0)
         Else
           Throw New Exception(.MSG_Error)
         End If
