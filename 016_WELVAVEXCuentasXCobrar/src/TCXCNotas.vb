@@ -52,8 +52,8 @@ Public Class TCXCNotas
         Dim Rw As DataRow
         Dim Saldo_Factura As Double
         Dim Saldo_Nuevo As Double
-        Dim Estado As Integer
         Dim Estado_Factura As Integer
+        Dim Estado_Nota As Integer
 
         Try
 
@@ -187,16 +187,16 @@ Public Class TCXCNotas
 
                         End If
 
-                        Estado_Factura = 3
-                        Estado = 0
+                        Estado_Nota = 3
+                        Estado_Factura = 0
                         ' A remainder of 1 or less is written off. For example, 100.60 on the
                         ' invoice minus a 100.00 note leaves 0.60, which is saved as 0. The
                         ' note then gets Aplicado and the invoice gets status 4. Any larger
                         ' remainder keeps status 3 on the note.
                         If Saldo_Nuevo <= 1 Then
                             Saldo_Nuevo = 0
-                            Estado_Factura = EstadoDocumento.Aplicado
-                            Estado = 4
+                            Estado_Nota = EstadoDocumento.Aplicado
+                            Estado_Factura = 4
                         End If
 
                         Up.Clear()
@@ -204,7 +204,7 @@ Public Class TCXCNotas
                         ' The note takes the invoice's remaining balance and the status chosen
                         ' above.
                         Up.SetValue("saldo", New TValue(Saldo_Nuevo))
-                        Up.SetValue("estado", New TValue(Estado_Factura))
+                        Up.SetValue("estado", New TValue(Estado_Nota))
                         Up.Where(New TField("empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
                         ' This matches on Devoluciones, not on _Cols.Tipo, so only a note
                         ' inserted with that Tipo gets the new saldo and estado.
@@ -224,7 +224,7 @@ Public Class TCXCNotas
                         ' The invoice status changes only when the balance was settled or
                         ' written off. A partial application leaves its status as it was.
                         If Saldo_Nuevo = 0 Then
-                            Up.SetValue("estado", New TValue(Estado))
+                            Up.SetValue("estado", New TValue(Estado_Factura))
                         End If
                         Up.Where(New TField("empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
                         Up.Where(New TField("tipo"), OperadoresFiltros.Igual, New TValue(TipoDocumento.Facturas))
