@@ -194,7 +194,7 @@ Public Class TFacturaElectronicaGUA
             End With
 
         Catch ex As Exception
-            _MsgError = "Guardar_Bitacora:  " + ex.Message.ToString
+            _MsgError = "Guardar_Bitacora:  " + ex.Message
             MENSAJES.Metodos.Save_Msg(Me, _MsgError, "Guardar_Bitacora")
             Return False
         End Try
@@ -287,28 +287,28 @@ Public Class TFacturaElectronicaGUA
 
                         ' The first entry that contains each label is used.
                         For i = 0 To _RespuestaInfile.Length - 1
-                            If _RespuestaInfile(i).ToString.Contains("serie:") Then
+                            If _RespuestaInfile(i).Contains("serie:") Then
                                 _pos_serie = i
                                 Exit For
                             End If
                         Next i
 
                         For i = 0 To _RespuestaInfile.Length - 1
-                            If _RespuestaInfile(i).ToString.Contains("numero:") Then
+                            If _RespuestaInfile(i).Contains("numero:") Then
                                 _pos_numero = i
                                 Exit For
                             End If
                         Next i
 
                         For i = 0 To _RespuestaInfile.Length - 1
-                            If _RespuestaInfile(i).ToString.Contains("uuid:") Then
+                            If _RespuestaInfile(i).Contains("uuid:") Then
                                 _pos_uuid = i
                                 Exit For
                             End If
                         Next i
 
                         For i = 0 To _RespuestaInfile.Length - 1
-                            If _RespuestaInfile(i).ToString.Contains("xml_certificado") Then
+                            If _RespuestaInfile(i).Contains("xml_certificado") Then
                                 _pos_xml = i
                                 Exit For
                             End If
@@ -416,21 +416,21 @@ Public Class TFacturaElectronicaGUA
                                     Dim _pos_error As Integer
 
                                     For i = 0 To _RespuestaInfile.Length - 1
-                                        If _RespuestaInfile(i).ToString.Contains("origen:") Then
+                                        If _RespuestaInfile(i).Contains("origen:") Then
                                             _pos_origen = i
                                             Exit For
                                         End If
                                     Next i
 
                                     For i = 0 To _RespuestaInfile.Length - 1
-                                        If _RespuestaInfile(i).ToString.Contains("descripcion:") Then
+                                        If _RespuestaInfile(i).Contains("descripcion:") Then
                                             _pos_descripcion = i
                                             Exit For
                                         End If
                                     Next i
 
                                     For i = 0 To _RespuestaInfile.Length - 1
-                                        If _RespuestaInfile(i).ToString.Contains("detalle:") Then
+                                        If _RespuestaInfile(i).Contains("detalle:") Then
                                             _pos_detalle = i
                                             Exit For
                                         End If
@@ -438,7 +438,7 @@ Public Class TFacturaElectronicaGUA
 
                                     _pos_error = 0
                                     For i = 0 To _RespuestaInfile.Length - 1
-                                        If _RespuestaInfile(i).ToString.Contains("mensaje_error") Then
+                                        If _RespuestaInfile(i).Contains("mensaje_error") Then
                                             _pos_error = i
                                             Exit For
                                         End If
@@ -477,35 +477,35 @@ Public Class TFacturaElectronicaGUA
                                 Dim _pos_error As Integer = 0
 
                                 For i = 0 To _RespuestaInfile.Length - 1
-                                    If _RespuestaInfile(i).ToString.Contains("origen:") Then
+                                    If _RespuestaInfile(i).Contains("origen:") Then
                                         _pos_origen = i
                                         Exit For
                                     End If
                                 Next i
 
                                 For i = 0 To _RespuestaInfile.Length - 1
-                                    If _RespuestaInfile(i).ToString.Contains("descripcion:") Then
+                                    If _RespuestaInfile(i).Contains("descripcion:") Then
                                         _pos_descripcion = i
                                         Exit For
                                     End If
                                 Next i
 
                                 For i = 0 To _RespuestaInfile.Length - 1
-                                    If _RespuestaInfile(i).ToString.Contains("detalle:") Then
+                                    If _RespuestaInfile(i).Contains("detalle:") Then
                                         _pos_detalle = i
                                         Exit For
                                     End If
                                 Next i
 
                                 For i = 0 To _RespuestaInfile.Length - 1
-                                    If _RespuestaInfile(i).ToString.Contains("por favor revise lo siguiente:") Then
+                                    If _RespuestaInfile(i).Contains("por favor revise lo siguiente:") Then
                                         _pos_revision = i
                                         Exit For
                                     End If
                                 Next i
 
                                 For i = 0 To _RespuestaInfile.Length - 1
-                                    If _RespuestaInfile(i).ToString.Contains("mensaje_error") Then
+                                    If _RespuestaInfile(i).Contains("mensaje_error") Then
                                         _pos_error = i
                                         Exit For
                                     End If
@@ -571,7 +571,7 @@ Public Class TFacturaElectronicaGUA
             End With
 
         Catch ex As Exception
-            _MsgError = "Numero de Acceso FE:  " + ex.Message.ToString
+            _MsgError = "Numero de Acceso FE:  " + ex.Message
             _resultado = False
         End Try
 
@@ -732,12 +732,12 @@ Public Class TFacturaElectronicaGUA
                 ' "&" must be replaced first, or the entities added after it would be escaped
                 ' again. For example, "A&B<C" becomes "A&amp;B&lt;C". An address that ends up
                 ' empty becomes "CIUDAD".
-                cadDireccion = cadDireccion.ToString.Replace("&", "&amp;")
-                cadDireccion = cadDireccion.ToString.Replace("""", "&quot;")
-                cadDireccion = cadDireccion.ToString.Replace("<", "&lt;")
-                cadDireccion = cadDireccion.ToString.Replace(">", "&gt;")
-                cadDireccion = cadDireccion.ToString.Replace("'", "&apos;")
-                cadDireccion = cadDireccion.ToString.Replace(Chr(31), "")
+                cadDireccion = cadDireccion.Replace("&", "&amp;")
+                cadDireccion = cadDireccion.Replace("""", "&quot;")
+                cadDireccion = cadDireccion.Replace("<", "&lt;")
+                cadDireccion = cadDireccion.Replace(">", "&gt;")
+                cadDireccion = cadDireccion.Replace("'", "&apos;")
+                cadDireccion = cadDireccion.Replace(Chr(31), "")
                 If cadDireccion = "" Then cadDireccion = "CIUDAD"
 
 
@@ -766,27 +766,27 @@ Public Class TFacturaElectronicaGUA
 
                 'Datos del receptor
                 sNombreReceptor = encode(.Item("NIT_Nombre"))
-                sNombreReceptor = sNombreReceptor.ToString.Replace("&", "&amp;")
-                sNombreReceptor = sNombreReceptor.ToString.Replace("""", "&quot;")
-                sNombreReceptor = sNombreReceptor.ToString.Replace("<", "&lt;")
-                sNombreReceptor = sNombreReceptor.ToString.Replace(">", "&gt;")
-                sNombreReceptor = sNombreReceptor.ToString.Replace("'", "&apos;")
-                sNombreReceptor = sNombreReceptor.ToString.Replace(Chr(31), "")
+                sNombreReceptor = sNombreReceptor.Replace("&", "&amp;")
+                sNombreReceptor = sNombreReceptor.Replace("""", "&quot;")
+                sNombreReceptor = sNombreReceptor.Replace("<", "&lt;")
+                sNombreReceptor = sNombreReceptor.Replace(">", "&gt;")
+                sNombreReceptor = sNombreReceptor.Replace("'", "&apos;")
+                sNombreReceptor = sNombreReceptor.Replace(Chr(31), "")
 
                 sDireccionReceptor = encode(.Item("NIT_Direccion"))
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace("&", "&amp;")
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace("""", "&quot;")
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace("<", "&lt;")
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace(">", "&gt;")
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace("'", "&apos;")
-                sDireccionReceptor = sDireccionReceptor.ToString.Replace(Chr(31), "")
+                sDireccionReceptor = sDireccionReceptor.Replace("&", "&amp;")
+                sDireccionReceptor = sDireccionReceptor.Replace("""", "&quot;")
+                sDireccionReceptor = sDireccionReceptor.Replace("<", "&lt;")
+                sDireccionReceptor = sDireccionReceptor.Replace(">", "&gt;")
+                sDireccionReceptor = sDireccionReceptor.Replace("'", "&apos;")
+                sDireccionReceptor = sDireccionReceptor.Replace(Chr(31), "")
 
                 If sDireccionReceptor = "" Then
                     sDireccionReceptor = "CIUDAD"
                 End If
 
                 sCorreoRecpetor = encode(.Item("NIT_Correo"))
-                sCorreoRecpetor = sCorreoRecpetor.ToString.Replace(Chr(31), "")
+                sCorreoRecpetor = sCorreoRecpetor.Replace(Chr(31), "")
 
                 ' The normalization is written into Datos, so later reads of the row see "CF". The
                 ' hyphens removed below turn "1234567-8" into "12345678".
@@ -1072,11 +1072,11 @@ Public Class TFacturaElectronicaGUA
 
                     'Acumulados
                     sNombreNIT = dr_Detalle.Item("Articulo_Nombre")
-                    sNombreNIT = sNombreNIT.ToString.Replace("&", "&amp;")
-                    sNombreNIT = sNombreNIT.ToString.Replace("""", "&quot;")
-                    sNombreNIT = sNombreNIT.ToString.Replace("<", "&lt;")
-                    sNombreNIT = sNombreNIT.ToString.Replace(">", "&gt;")
-                    sNombreNIT = sNombreNIT.ToString.Replace("'", "&apos;")
+                    sNombreNIT = sNombreNIT.Replace("&", "&amp;")
+                    sNombreNIT = sNombreNIT.Replace("""", "&quot;")
+                    sNombreNIT = sNombreNIT.Replace("<", "&lt;")
+                    sNombreNIT = sNombreNIT.Replace(">", "&gt;")
+                    sNombreNIT = sNombreNIT.Replace("'", "&apos;")
 
                     ' Code 2 goes with a zero unit tax and code 1 with any other, matching the
                     ' exempt test in the arithmetic above.
@@ -1206,11 +1206,11 @@ Public Class TFacturaElectronicaGUA
 
                         'Acumulados
                         sNombreNIT = _Articulo_Nombre
-                        sNombreNIT = sNombreNIT.ToString.Replace("&", "&amp;")
-                        sNombreNIT = sNombreNIT.ToString.Replace("""", "&quot;")
-                        sNombreNIT = sNombreNIT.ToString.Replace("<", "&lt;")
-                        sNombreNIT = sNombreNIT.ToString.Replace(">", "&gt;")
-                        sNombreNIT = sNombreNIT.ToString.Replace("'", "&apos;")
+                        sNombreNIT = sNombreNIT.Replace("&", "&amp;")
+                        sNombreNIT = sNombreNIT.Replace("""", "&quot;")
+                        sNombreNIT = sNombreNIT.Replace("<", "&lt;")
+                        sNombreNIT = sNombreNIT.Replace(">", "&gt;")
+                        sNombreNIT = sNombreNIT.Replace("'", "&apos;")
 
 
                         If iMontoImpuesto = 0 Then
@@ -1300,7 +1300,7 @@ Public Class TFacturaElectronicaGUA
 
                 ' The reply is split on commas. Each field is later found by its label text, not
                 ' by position, and a value that contains a comma is split across entries.
-                _RespuestaInfile = responseFact.ToString().Split(","c)
+                _RespuestaInfile = responseFact.Split(","c)
 
                 ' A first entry of "respuesta:false", in any case, returns False with _MsgError
                 ' still Nothing and without reading the JSON files.
