@@ -302,14 +302,14 @@ Public Class TEnvioCorreo
         vRetorno &= "<img src='" + pEmail.Imagen_Logo + "' alt='imgFactura' width='220' height='135' />"
         vRetorno &= "</div></br><div>"
         Try
-            Dim deliveries = doc.GetElementsByTagName("Documento")
+            Dim NodosDocumento = doc.GetElementsByTagName("Documento")
             Dim vTexto As String = ""
 
-            For Each delivery As XmlNode In deliveries
-                For Each airport As XmlNode In delivery.ChildNodes
+            For Each Documento As XmlNode In NodosDocumento
+                For Each NodoDatos As XmlNode In Documento.ChildNodes
                     ' Attributes are read by position: 0 is the text, 1 the alignment, 2 the
                     ' format. Their order in the stored XML therefore matters.
-                    vTexto = airport.Attributes(0).Value
+                    vTexto = NodoDatos.Attributes(0).Value
                     If vTexto.Trim() = "" Then
                         vRetorno &= "</br>"
                     ElseIf InStr(1, vTexto.Trim(), "LDQR:") > 0 Then 'Imagenes
@@ -327,12 +327,12 @@ Public Class TEnvioCorreo
                         vTexto = Replace(vTexto, " ", "&nbsp;", 1)
                         ' Normal and Encabezado both render bold, Cabezote renders plain, and any
                         ' other format value is left out.
-                        If airport.Attributes(2).Value = TFormatoTextoFactura.Normal Then
-                            vRetorno &= "<p style='" & TextAlign(airport.Attributes(1).Value) & "'><strong>" & vTexto & "</strong></p>"
-                        ElseIf airport.Attributes(2).Value = TFormatoTextoFactura.Encabezado Then
-                            vRetorno &= "<p style='" & TextAlign(airport.Attributes(1).Value) & "'><strong>" & vTexto & "</strong></p>"
-                        ElseIf airport.Attributes(2).Value = TFormatoTextoFactura.Cabezote Then
-                            vRetorno &= "<p style='" & TextAlign(airport.Attributes(1).Value) & "'>" & vTexto & "</p>"
+                        If NodoDatos.Attributes(2).Value = TFormatoTextoFactura.Normal Then
+                            vRetorno &= "<p style='" & TextAlign(NodoDatos.Attributes(1).Value) & "'><strong>" & vTexto & "</strong></p>"
+                        ElseIf NodoDatos.Attributes(2).Value = TFormatoTextoFactura.Encabezado Then
+                            vRetorno &= "<p style='" & TextAlign(NodoDatos.Attributes(1).Value) & "'><strong>" & vTexto & "</strong></p>"
+                        ElseIf NodoDatos.Attributes(2).Value = TFormatoTextoFactura.Cabezote Then
+                            vRetorno &= "<p style='" & TextAlign(NodoDatos.Attributes(1).Value) & "'>" & vTexto & "</p>"
                         End If
                     End If
 
