@@ -270,13 +270,13 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                         ' Style 0 and 1 both render bold and 2 renders plain. Any other value
                         ' emits nothing for that line.
-                        If NodoDatos.Attributes.Item(2).Value = 0 Then
+                        If NodoDatos.Attributes.Item(2).Value = TFormatoTextoFactura.Normal Then
                             'Formato normal
                             s = s + "<p style='" + TextAlign(NodoDatos.Attributes.Item(1).Value) + "'>" + "<strong>" + _Descripcion + "</strong>" + "</p>"
-                        ElseIf NodoDatos.Attributes.Item(2).Value = 1 Then
+                        ElseIf NodoDatos.Attributes.Item(2).Value = TFormatoTextoFactura.Encabezado Then
                             'Negrita
                             s = s + "<p style='" + TextAlign(NodoDatos.Attributes.Item(1).Value) + "'><strong>" + _Descripcion + "</strong></p>"
-                        ElseIf NodoDatos.Attributes.Item(2).Value = 2 Then
+                        ElseIf NodoDatos.Attributes.Item(2).Value = TFormatoTextoFactura.Cabezote Then
                             'Normal
                             s = s + "<p style='" + TextAlign(NodoDatos.Attributes.Item(1).Value) + "'>" + _Descripcion + "</p>"
                         End If
@@ -303,9 +303,9 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
     ''' </summary>
     Private Function TextAlign(pAling As Integer) As String
 
-        If pAling = 0 Then
+        If pAling = TAlineacion.Izquierda Then
             Return "text-align: left;"
-        ElseIf pAling = 1 Then
+        ElseIf pAling = TAlineacion.Centrado Then
             Return "text-align: center;"
         Else
             Return "text-align: right;"
