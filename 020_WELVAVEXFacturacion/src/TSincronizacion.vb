@@ -1930,7 +1930,7 @@ Public Class TSincronizacion
                 ' True, so _Data never silently lacks that table. Its column types differ from a
                 ' real result: Consecutivo is Int32 and the date is a string. Because And
                 ' evaluates both sides, pNombre_Consecutivo must not be Nothing here.
-                If _FechaUltimaSinc = CDate("1900/01/01") And pNombre_Consecutivo.ToLower.ToString = "consecutivo" Then
+                If _FechaUltimaSinc = CDate("1900/01/01") And pNombre_Consecutivo.ToLower = "consecutivo" Then
 
                     Dim _TableDummy As New DataTable
 
