@@ -79,26 +79,26 @@ Partial Public Class TCXCRecibo
     Private Function modificarCuota() As Boolean
         Try
             Dim upd As TUpdate
-            Dim ads As New TCXCAgente(_Transaccion_FAS.Conexion)
+            Dim agente As New TCXCAgente(_Transaccion_FAS.Conexion)
             Dim moneda As New TCXCMoneda(_Transaccion_FAS.Conexion)
 
-            ads.Col.Empresa = _Cols.Empresa
-            ads.Col.ID = _Cols.Cobrador
-            ads.ListKey()
+            agente.Col.Empresa = _Cols.Empresa
+            agente.Col.ID = _Cols.Cobrador
+            agente.ListKey()
 
             Dim cambioPagoHist As Double = moneda.obtenerTipoCambio(_Cols.Moneda, _Cols.Fecha)
-            Dim cambioMonedaAdmin As Double = moneda.obtenerTipoCambio(ads.Col.Moneda, _Cols.Fecha)
+            Dim cambioMonedaAdmin As Double = moneda.obtenerTipoCambio(agente.Col.Moneda, _Cols.Fecha)
 
             ' The quota is kept in the collector's currency, so the payment is converted using the
             ' rates on the receipt date.
-            Dim monto As Double = cambiar(moneda.obtenerMonedaBaseID(), _Cols.Moneda, ads.Col.Moneda, cambioPagoHist, cambioMonedaAdmin, _Cols.Monto)
+            Dim monto As Double = cambiar(moneda.obtenerMonedaBaseID(), _Cols.Moneda, agente.Col.Moneda, cambioPagoHist, cambioMonedaAdmin, _Cols.Monto)
 
             upd = New TUpdate(_Transaccion_FAS.Conexion)
             upd.Table = "cxc_Cuotas"
             ' This receipt's converted amount is added to the existing quota.
             upd.SetValue("Monto", New TExpOperation(New TField("Monto"), OperacionExp.Suma, New TValue(monto)))
             upd.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
-            upd.Where(New TField("Agente"), 0, New TValue(ads.Col.ID))
+            upd.Where(New TField("Agente"), 0, New TValue(agente.Col.ID))
             upd.Where(New TField("Tipo"), 0, New TValue(2))
             upd.Where(New TField("Mes"), 0, New TValue(_Cols.Fecha.Month))
             upd.Where(New TField("Ano"), 0, New TValue(_Cols.Fecha.Year))
