@@ -17,12 +17,12 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "CxC_Recibo_ServExterno"
                 .SetValue("Servicio_Recibo_Estado", New WELVAVEX.AccesoDatos.TValue("RE"))
-                .Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Empresa))
-                .Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Sucursal))
-                .Where(New WELVAVEX.AccesoDatos.TField("Caja_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_ID))
-                .Where(New WELVAVEX.AccesoDatos.TField("Tipo_Id"), 0, New WELVAVEX.AccesoDatos.TValue(3))
-                .Where(New WELVAVEX.AccesoDatos.TField("Recibo_Servicio_Externo"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Numero))
-                .Where(New WELVAVEX.AccesoDatos.TField("Servicio_Recibo_Estado"), 0, New WELVAVEX.AccesoDatos.TValue("AP"))
+                .Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Empresa))
+                .Where(New WELVAVEX.AccesoDatos.TField("Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Sucursal))
+                .Where(New WELVAVEX.AccesoDatos.TField("Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_ID))
+                .Where(New WELVAVEX.AccesoDatos.TField("Tipo_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(3))
+                .Where(New WELVAVEX.AccesoDatos.TField("Recibo_Servicio_Externo"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Numero))
+                .Where(New WELVAVEX.AccesoDatos.TField("Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue("AP"))
                 If .Execute Then
                     If .RowAfected > 0 Then
                         Return True
@@ -46,12 +46,12 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 .From(New TFrom("CxC_Recibo", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Empresa))
-                .Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Sucursal))
-                .Where(New TField("A", "Caja_Id"), 2, New TValue(0))
-                .Where(New TField("A", "Recibo_Id"), 0, New TValue(_Cols.Numero))
-                .Where(New TField("A", "Tipo_Id"), 0, New TValue(3))
-                .Where(New TField("A", "Recibo_Clase"), 0, New TValue(1))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sucursal))
+                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("A", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
+                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
+                .Where(New TField("A", "Recibo_Clase"), OperadoresFiltros.Igual, New TValue(1))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -165,11 +165,11 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
             ' "9" above "12". Example: ids "7", "12" and "A3" give 12, so the next id is 13.
             .Selected(New TMax(New TCast(New TField("A", "Recibo_id"), TypeField.Numeric), "Maximo"))
             .From(New TFrom("CxC_Recibo", "A", True))
-            .Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            .Where(New TField("Suc_Id"), 0, New TValue(_Cols.Sucursal))
-            .Where(New TField("Caja_Id"), 0, New TValue(_Cols.Caja_ID))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sucursal))
+            .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_ID))
             ' Keeps non-numeric ids out of the cast, so the cast cannot fail on them.
-            .Where(New TField("ISNUMERIC(Recibo_id)"), 0, New TValue(1))
+            .Where(New TField("ISNUMERIC(Recibo_id)"), OperadoresFiltros.Igual, New TValue(1))
             If .Open Then
                 Numero = .Data.Rows(0).Item("Maximo")
                 ' No numeric id yet for this register, so numbering starts at 1.
@@ -300,8 +300,8 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 ' date.
                 .SetValue("Fecha_UltPago", New TValue(Now))
                 .SetValue("Fecha_UltMovi", New TValue(Now))
-                .Where(New TField("ID"), 0, New TValue(_Cols.Cliente))
-                .Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+                .Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente))
+                .Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
                 If .Execute Then
                     Return True
                 Else
@@ -347,11 +347,11 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
             consulta.Selected(New TField("A", "Monto"))
             consulta.Selected(New TField("A", "Comision"))
             consulta.From(New TFrom("cxc_Cuotas", "A", True))
-            consulta.Where(New TField("A", "Empresa"), 0, New TValue(_Cols.Empresa))
-            consulta.Where(New TField("A", "Agente"), 0, New TValue(_Cols.Cobrador))
-            consulta.Where(New TField("A", "Tipo"), 0, New TValue(2)) 'asignando cobrador
-            consulta.Where(New TField("A", "Mes"), 0, New TValue(_Cols.Fecha.Month))
-            consulta.Where(New TField("A", "Ano"), 0, New TValue(_Cols.Fecha.Year))
+            consulta.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            consulta.Where(New TField("A", "Agente"), OperadoresFiltros.Igual, New TValue(_Cols.Cobrador))
+            consulta.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(2)) 'asignando cobrador
+            consulta.Where(New TField("A", "Mes"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha.Month))
+            consulta.Where(New TField("A", "Ano"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha.Year))
 
             ' A failed query also returns False. The caller then takes the insert path, though
             ' _MsgError is set.
@@ -383,8 +383,8 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
             With actualiza
                 .Table = "cxc_Contadores"
                 .SetValue("value", New TValue(valor))
-                .Where(New TField("nombre"), 0, New TValue("TIPODOCU0002")) 'documento recibo de dinero
-                .Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+                .Where(New TField("nombre"), OperadoresFiltros.Igual, New TValue("TIPODOCU0002")) 'documento recibo de dinero
+                .Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
                 If .Execute Then
                     Return True
                 Else
@@ -409,8 +409,8 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
             With actualiza
                 .Table = "cxc_Contadores"
                 .SetValue("value", New TValue(valor))
-                .Where(New TField("nombre"), 0, New TValue("TIPODOCU0003")) '-asignando el nombre con el cual se guarda en el contador
-                .Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+                .Where(New TField("nombre"), OperadoresFiltros.Igual, New TValue("TIPODOCU0003")) '-asignando el nombre con el cual se guarda en el contador
+                .Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
                 If .Execute Then
                     Return True
                 Else

@@ -22,8 +22,8 @@ Partial Public Class TCXCRecibo
             ' number.
             upd.SetValue("value", New TValue(valor))
 
-            upd.Where(New TField("nombre"), 0, New TValue("TIPODOCU0004"))
-            upd.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+            upd.Where(New TField("nombre"), OperadoresFiltros.Igual, New TValue("TIPODOCU0004"))
+            upd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
 
             If upd.Execute = True Then
                 Return True
@@ -97,11 +97,11 @@ Partial Public Class TCXCRecibo
             upd.Table = "cxc_Cuotas"
             ' This receipt's converted amount is added to the existing quota.
             upd.SetValue("Monto", New TExpOperation(New TField("Monto"), OperacionExp.Suma, New TValue(monto)))
-            upd.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
-            upd.Where(New TField("Agente"), 0, New TValue(agente.Col.ID))
-            upd.Where(New TField("Tipo"), 0, New TValue(2))
-            upd.Where(New TField("Mes"), 0, New TValue(_Cols.Fecha.Month))
-            upd.Where(New TField("Ano"), 0, New TValue(_Cols.Fecha.Year))
+            upd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            upd.Where(New TField("Agente"), OperadoresFiltros.Igual, New TValue(agente.Col.ID))
+            upd.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(2))
+            upd.Where(New TField("Mes"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha.Month))
+            upd.Where(New TField("Ano"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha.Year))
 
             If upd.Execute Then
                 Return True
@@ -261,9 +261,9 @@ Partial Public Class TCXCRecibo
             updFactura.SetValue("Saldo", setSaldo)
             updFactura.SetValue("Estado", New TValue(pEstado))
 
-            updFactura.Where(New TField("Tipo"), 0, New TValue(pTipo))
-            updFactura.Where(New TField("Numero"), 0, New TValue(pNumero))
-            updFactura.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+            updFactura.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
+            updFactura.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(pNumero))
+            updFactura.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
 
             If updFactura.Execute Then
                 Return True
@@ -288,9 +288,9 @@ Partial Public Class TCXCRecibo
             updNota.SetValue("Saldo", setSaldo)
             updNota.SetValue("Estado", New TValue(pEstado))
 
-            updNota.Where(New TField("Tipo"), 0, New TValue(pTipo))
-            updNota.Where(New TField("Numero"), 0, New TValue(pNumero))
-            updNota.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
+            updNota.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
+            updNota.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(pNumero))
+            updNota.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
 
             If updNota.Execute Then
                 Return True
@@ -321,8 +321,8 @@ Partial Public Class TCXCRecibo
             updTramite.SetValue("Saldo", setSaldo)
             updTramite.SetValue("Estado", caseEstado)
 
-            updTramite.Where(New TField("Empresa"), 0, New TValue(_Cols.Empresa))
-            updTramite.Where(New TField("Tramite"), 0, New TValue(pTramite))
+            updTramite.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            updTramite.Where(New TField("Tramite"), OperadoresFiltros.Igual, New TValue(pTramite))
 
             If updTramite.Execute Then
                 Return True
@@ -349,9 +349,9 @@ Partial Public Class TCXCRecibo
                 qry.Selected(New TField("A", "Empresa"))
 
                 qry.From(New TFrom("cxc_Notas", "A", True))
-                qry.Where(New TField("A", "Tipo"), 0, New TValue(pTipo))
-                qry.Where(New TField("A", "Numero"), 0, New TValue(pNumero))
-                qry.Where(New TField("A", "Empresa"), 0, New TValue(_Cols.Empresa))
+                qry.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
+                qry.Where(New TField("A", "Numero"), OperadoresFiltros.Igual, New TValue(pNumero))
+                qry.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             Else
                 qry.Selected(New TField("A", "Saldo"))
                 qry.Selected(New TField("A", "Tipo"))
@@ -359,9 +359,9 @@ Partial Public Class TCXCRecibo
                 qry.Selected(New TField("A", "Empresa"))
 
                 qry.From(New TFrom("cxc_Facturas", "A", True))
-                qry.Where(New TField("A", "Tipo"), 0, New TValue(pTipo))
-                qry.Where(New TField("A", "Numero"), 0, New TValue(pNumero))
-                qry.Where(New TField("A", "Empresa"), 0, New TValue(_Cols.Empresa))
+                qry.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
+                qry.Where(New TField("A", "Numero"), OperadoresFiltros.Igual, New TValue(pNumero))
+                qry.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             End If
 
             If qry.Open Then
