@@ -29,18 +29,18 @@ Partial Public Class TApartadoEncabezado
 
             ' The queue keeps the receipt number in its Factura_Id column, so it is matched
             ' against Recibo_Id rather than against a document number.
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Caja_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Recibo_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Recibo_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"))
 
             ' Suc_Documento, Caja_Documento and Documento_Id on the receipt point to the layaway
             ' it pays. That is why the layaway's branch, cashbox and number from _Cols are
             ' compared here, not the receipt's own keys. TipoDoc_id is not part of this match.
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Suc_Documento"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Caja_Documento"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Documento_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Suc_Documento"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Caja_Documento"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("R", "Documento_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id))
 
 
             ' Previous results are replaced only when the query opens. On failure the earlier data
@@ -93,29 +93,29 @@ Partial Public Class TApartadoEncabezado
             Query.From(New WELVAVEX.AccesoDatos.TFrom("Sucursal", "S", True))
             Query.From(New WELVAVEX.AccesoDatos.TFrom("Apartado_Encabezado", "A", True))
 
-            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
 
-            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.TipoDocumento))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.TipoDocumento))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
             ' A Caja of zero or less searches all cashboxes of the branch.
-            If Param.Caja > 0 Then Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Caja))
+            If Param.Caja > 0 Then Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Caja))
 
             If Param.TipoFiltro = TParam.FACTURA Then
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Id))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.FECHA Then
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), 4, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
                 ' The bound passed is one day after FechaHasta. For example, FechaHasta 10 March
                 ' gives 11 March 00:00, so documents stamped with a time later on the last day
                 ' still fall in the range.
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), 3, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
             ElseIf Param.TipoFiltro = TParam.TEXT Then
                 ' The name search adds a date range only when both dates are after 1900-01-01, so
                 ' unset dates search across all dates. If one date is set, the range is ignored.
                 If Param.FechaDesde.Date > CDate("1900/01/01") And Param.FechaHasta.Date > CDate("1900/01/01") Then
-                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), 4, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
-                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), 3, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
+                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
+                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
                 End If
                 Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Cliente"), 6, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
@@ -177,30 +177,30 @@ Partial Public Class TApartadoEncabezado
             Query.From(New WELVAVEX.AccesoDatos.TFrom("Recibo", "A", True))
             Query.From(New WELVAVEX.AccesoDatos.TFrom("Apartado_Encabezado", "E", True))
 
-            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
 
-            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
-            If Param.Caja > 0 Then Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Caja))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
+            If Param.Caja > 0 Then Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Caja))
 
-            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             ' The document type is fixed to APARTADO. Together with the key matches below, a
             ' receipt without a matching layaway header is not returned.
-            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "TipoDoc_id"), 0, New WELVAVEX.AccesoDatos.TValue(TTipoDoc.APARTADO))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Suc_Documento"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Caja_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Caja_Documento"))
-            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Factura_Id"), 0, New WELVAVEX.AccesoDatos.TField("A", "Documento_Id"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "TipoDoc_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(TTipoDoc.APARTADO))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Documento"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Caja_Documento"))
+            Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Factura_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Documento_Id"))
 
             If Param.TipoFiltro = TParam.FACTURA Then
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Id"), 0, New WELVAVEX.AccesoDatos.TValue(Param.Id))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.FECHA Then
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), 4, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
-                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), 3, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
+                Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), OperadoresFiltros.Menor, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
             ElseIf Param.TipoFiltro = TParam.TEXT Then
                 If Param.FechaDesde.Date > CDate("1900/01/01") And Param.FechaHasta.Date > CDate("1900/01/01") Then
-                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), 4, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
-                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), 3, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
+                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
+                    Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Fecha"), OperadoresFiltros.Menor, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta.AddDays(1)))
                 End If
                 Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Factura_Cliente"), 6, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
@@ -267,11 +267,11 @@ Partial Public Class TApartadoEncabezado
 
         pQuery.From(New WELVAVEX.AccesoDatos.TFrom(pTablaDetalle, "A", True))
 
-        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.TipoDoc_id))
-        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
-        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id))
-        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), 0, New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id))
+        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.TipoDoc_id))
+        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id))
+        pQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id))
         ' Keeps only lines where Detalle_Cantidad minus Detalle_Saldo is above zero. For example,
         ' quantity 5 with saldo 2 gives 3 and is kept, while quantity 5 with saldo 5 gives 0 and
         ' is dropped.

@@ -83,42 +83,42 @@ Partial Public Class TFactura
                 ' These five values pick the one ticket. The conditions after them tie every other
                 ' table to it, so a ticket lacking a matching vendor, service, lookup key, branch
                 ' or chain row returns no rows and the method returns False.
-                .Where(New TField("TE", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                .Where(New TField("TE", "TipoDoc_Id"), 0, New TValue(_Cols.TipoDoc_id))
-                .Where(New TField("TE", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                .Where(New TField("TE", "Caja_Id"), 0, New TValue(_Cols.Caja_Id))
-                .Where(New TField("TE", "Factura_Id"), 0, New TValue(_Cols.Factura_Id))
+                .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                .Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("TE", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .Where(New TField("TE", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                 ' Every link repeats Emp_Id so that a row of one company is never paired with a
                 ' row of another.
-                .Where(New TField("TE", "Emp_Id"), 0, New TField("V", "Emp_Id"))
-                .Where(New TField("TE", "Vendedor_Id"), 0, New TField("V", "Vendedor_Id"))
+                .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
+                .Where(New TField("TE", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
 
-                .Where(New TField("TE", "Emp_Id"), 0, New TField("TDS", "Emp_Id"))
-                .Where(New TField("TE", "TipoDoc_Id"), 0, New TField("TDS", "TipoDoc_Id"))
-                .Where(New TField("TE", "Suc_Id"), 0, New TField("TDS", "Suc_Id"))
-                .Where(New TField("TE", "Caja_Id"), 0, New TField("TDS", "Caja_Id"))
-                .Where(New TField("TE", "Factura_Id"), 0, New TField("TDS", "Factura_Id"))
+                .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("TDS", "Emp_Id"))
+                .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TDS", "TipoDoc_Id"))
+                .Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TField("TDS", "Suc_Id"))
+                .Where(New TField("TE", "Caja_Id"), OperadoresFiltros.Igual, New TField("TDS", "Caja_Id"))
+                .Where(New TField("TE", "Factura_Id"), OperadoresFiltros.Igual, New TField("TDS", "Factura_Id"))
 
-                .Where(New TField("TDS", "Emp_Id"), 0, New TField("SE", "Emp_Id"))
-                .Where(New TField("TDS", "Autorizador_Id"), 0, New TField("SE", "Autorizador_Id"))
-                .Where(New TField("TDS", "Servicio_Id"), 0, New TField("SE", "Servicio_Id"))
+                .Where(New TField("TDS", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+                .Where(New TField("TDS", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SE", "Autorizador_Id"))
+                .Where(New TField("TDS", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SE", "Servicio_Id"))
 
 
-                .Where(New TField("TDS", "Emp_Id"), 0, New TField("SELC", "Emp_Id"))
-                .Where(New TField("TDS", "Autorizador_Id"), 0, New TField("SELC", "Autorizador_Id"))
-                .Where(New TField("TDS", "Servicio_Id"), 0, New TField("SELC", "Servicio_Id"))
-                .Where(New TField("TDS", "Servicio_Llave_Consulta"), 0, New TField("SELC", "Servicio_Llave_Id"))
+                .Where(New TField("TDS", "Emp_Id"), OperadoresFiltros.Igual, New TField("SELC", "Emp_Id"))
+                .Where(New TField("TDS", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SELC", "Autorizador_Id"))
+                .Where(New TField("TDS", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SELC", "Servicio_Id"))
+                .Where(New TField("TDS", "Servicio_Llave_Consulta"), OperadoresFiltros.Igual, New TField("SELC", "Servicio_Llave_Id"))
 
 
                 'NO se si el SELC.servicio_llave_id es el correcto
 
-                .Where(New TField("TE", "Emp_Id"), 0, New TField("S", "Emp_Id"))
-                .Where(New TField("TE", "Suc_Id"), 0, New TField("S", "Suc_Id"))
+                .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+                .Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
                 ' The branch is joined only to reach its chain; none of its own columns is
                 ' selected.
-                .Where(New TField("S", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-                .Where(New TField("S", "Cadena_Id"), 0, New TField("C", "Cadena_Id"))
+                .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
             End With
 
             ' A reprinted ticket may already have been billed, so the invoice tables are searched
@@ -172,41 +172,41 @@ Partial Public Class TFactura
                     .From(New TFrom("Sucursal", "S", True))
                     .From(New TFrom("Cadena", "C", True))
 
-                    .Where(New TField("FE", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                    .Where(New TField("FE", "TipoDoc_Id"), 0, New TValue(_Cols.TipoDoc_id))
-                    .Where(New TField("FE", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-                    .Where(New TField("FE", "Caja_Id"), 0, New TValue(_Cols.Caja_Id))
-                    .Where(New TField("FE", "Factura_Id"), 0, New TValue(_Cols.Factura_Id))
+                    .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                    .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
-                    .Where(New TField("FE", "Emp_Id"), 0, New TField("V", "Emp_Id"))
-                    .Where(New TField("FE", "Vendedor_Id"), 0, New TField("V", "Vendedor_Id"))
+                    .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
+                    .Where(New TField("FE", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
 
-                    .Where(New TField("FE", "Emp_Id"), 0, New TField("FDS", "Emp_Id"))
-                    .Where(New TField("FE", "TipoDoc_Id"), 0, New TField("FDS", "TipoDoc_Id"))
-                    .Where(New TField("FE", "Suc_Id"), 0, New TField("FDS", "Suc_Id"))
-                    .Where(New TField("FE", "Caja_Id"), 0, New TField("FDS", "Caja_Id"))
-                    .Where(New TField("FE", "Factura_Id"), 0, New TField("FDS", "Factura_Id"))
-
-
-                    .Where(New TField("FDS", "Emp_Id"), 0, New TField("SE", "Emp_Id"))
-                    .Where(New TField("FDS", "Autorizador_Id"), 0, New TField("SE", "Autorizador_Id"))
-                    .Where(New TField("FDS", "Servicio_Id"), 0, New TField("SE", "Servicio_Id"))
+                    .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FDS", "Emp_Id"))
+                    .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FDS", "TipoDoc_Id"))
+                    .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FDS", "Suc_Id"))
+                    .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("FDS", "Caja_Id"))
+                    .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TField("FDS", "Factura_Id"))
 
 
+                    .Where(New TField("FDS", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+                    .Where(New TField("FDS", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SE", "Autorizador_Id"))
+                    .Where(New TField("FDS", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SE", "Servicio_Id"))
 
-                    .Where(New TField("FDS", "Emp_Id"), 0, New TField("SELC", "Emp_Id"))
-                    .Where(New TField("FDS", "Autorizador_Id"), 0, New TField("SELC", "Autorizador_Id"))
-                    .Where(New TField("FDS", "Servicio_Id"), 0, New TField("SELC", "Servicio_Id"))
-                    .Where(New TField("FDS", "Servicio_Llave_Consulta"), 0, New TField("SELC", "Servicio_Llave_Id"))
+
+
+                    .Where(New TField("FDS", "Emp_Id"), OperadoresFiltros.Igual, New TField("SELC", "Emp_Id"))
+                    .Where(New TField("FDS", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SELC", "Autorizador_Id"))
+                    .Where(New TField("FDS", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SELC", "Servicio_Id"))
+                    .Where(New TField("FDS", "Servicio_Llave_Consulta"), OperadoresFiltros.Igual, New TField("SELC", "Servicio_Llave_Id"))
 
 
                     'NO se si el SELC.servicio_llave_id es el correcto
 
 
-                    .Where(New TField("FE", "Emp_Id"), 0, New TField("S", "Emp_Id"))
-                    .Where(New TField("FE", "Suc_Id"), 0, New TField("S", "Suc_Id"))
-                    .Where(New TField("S", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-                    .Where(New TField("S", "Cadena_Id"), 0, New TField("C", "Cadena_Id"))
+                    .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+                    .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+                    .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                    .Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
                 End With
 
                 Dim Qr_Union As New TUnion(_Transaccion.Conexion)

@@ -39,14 +39,14 @@ Partial Public Class TPreventa
             lQry.From(New TFrom("Articulo", "B", True))
             ' The two Articulo conditions match on company as well as article, so the name
             ' comes from the same company's catalogue.
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-            lQry.Where(New TField("A", "Articulo_id"), 0, New TField("B", "Articulo_id"))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            lQry.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             ' The ticket key comes from _Cols.Factura_Id, not from a Preventa field. The same
             ' holds in every loader below.
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
 
             If lQry.Open Then
@@ -86,10 +86,10 @@ Partial Public Class TPreventa
             lQry.Selected(New TField("A", "Impuesto_Monto"))
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Servicio_Impuesto", "A", True))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
 
             If lQry.Open Then
@@ -131,17 +131,17 @@ Partial Public Class TPreventa
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Servicio", "A", True))
             lQry.From(New TFrom("PV_Servicio", "B", True))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-            lQry.Where(New TField("A", "Servicio_id"), 0, New TField("B", "Servicio_id"))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            lQry.Where(New TField("A", "Servicio_id"), OperadoresFiltros.Igual, New TField("B", "Servicio_id"))
 
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             ' This is the only condition that compares with operator code 2 instead of 0, so
             ' the result may hold fewer than all of the ticket's service lines.
-            lQry.Where(New TField("A", "Detalle_Total"), 2, New TValue(0))
+            lQry.Where(New TField("A", "Detalle_Total"), OperadoresFiltros.Mayor, New TValue(0))
 
 
             If lQry.Open Then
@@ -181,12 +181,12 @@ Partial Public Class TPreventa
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Pendiente_Entrega", "A", True))
             lQry.From(New TFrom("Articulo", "B", True))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-            lQry.Where(New TField("A", "Articulo_id"), 0, New TField("B", "Articulo_id"))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            lQry.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
 
             If lQry.Open Then
@@ -229,10 +229,10 @@ Partial Public Class TPreventa
             lQry.Selected(New TField("A", "Descuento_Origen", "Origen"))
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Descuento", "A", True))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
 
             If lQry.Open Then
@@ -270,10 +270,10 @@ Partial Public Class TPreventa
             lQry.Selected(New TField("A", "Descuento_Origen", "Origen"))
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Descuento_Nota", "A", True))
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If lQry.Open Then
                 lQry.Data.TableName = "Descuento_Notas"
@@ -320,10 +320,10 @@ Partial Public Class TPreventa
 
             lQry.From(New TFrom("PV_Preventa_Detalle_Cupon", "A", True))
 
-            lQry.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            lQry.Where(New TField("A", "TipoDoc_id"), 0, New TValue(_Cols.TipoDoc_id))
-            lQry.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
-            lQry.Where(New TField("A", "Preventa_Id"), 0, New TValue(_Cols.Factura_Id))
+            lQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQry.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            lQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            lQry.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             ' An empty result still counts as success. Only a failed Open or an exception
             ' returns False.

@@ -98,10 +98,10 @@ Public Class TSincronizacion
             Dim _Q_Tablas As New TQuery(_Conexion)
             Dim _J_Caja As New TJoin(TTipoJoin.LeftJoin, "PV_Sincroniza_Tablas_Caja", "B", True)
             With _J_Caja
-                .Where(New TField("A", "Tabla_Nombre"), 0, New TField("B", "Tabla_Nombre"))
-                .Where(New TField("B", "Emp_id"), 0, New TValue(pEmp_id))
-                .Where(New TField("B", "Suc_id"), 0, New TValue(pSuc_id))
-                .Where(New TField("B", "Caja_id"), 0, New TValue(pCaja_id))
+                .Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Igual, New TField("B", "Tabla_Nombre"))
+                .Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                .Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+                .Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
             End With
 
             _Q_Tablas.Selected(New TField("A", "Tabla_Nombre"))
@@ -142,7 +142,7 @@ Public Class TSincronizacion
 
             _Q_Tablas.Selected(New TField("A", "Tabla_Nombre"))
             _Q_Tablas.From(New TFrom("PV_Sincroniza_Tablas", "A", True))
-            _Q_Tablas.Where(New TField("A", "Tabla_Prioridad"), 0, New TValue(pPrioridad))
+            _Q_Tablas.Where(New TField("A", "Tabla_Prioridad"), OperadoresFiltros.Igual, New TValue(pPrioridad))
 
             _Q_Tablas.OrdenBy("A", "Tabla_Orden")
 
@@ -207,10 +207,10 @@ Public Class TSincronizacion
 
             _Q_Modify.SetValue("Tabla_Fec_Sincroniza", New TValue(pFecha))
 
-            _Q_Modify.Where(New TField("Emp_id"), 0, New TValue(pEmp_id))
-            _Q_Modify.Where(New TField("Suc_id"), 0, New TValue(pSuc_id))
-            _Q_Modify.Where(New TField("Caja_id"), 0, New TValue(pCaja_id))
-            _Q_Modify.Where(New TField("Tabla_Nombre"), 0, New TValue(pTable))
+            _Q_Modify.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Q_Modify.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            _Q_Modify.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
+            _Q_Modify.Where(New TField("Tabla_Nombre"), OperadoresFiltros.Igual, New TValue(pTable))
 
             If _Q_Modify.Execute() Then
 
@@ -273,7 +273,7 @@ Public Class TSincronizacion
             _Q_Tablas.From(New TFrom("PV_Sincroniza_Tablas", "A", True))
 
             If pTable.ToUpper <> "TODOS" Then
-                _Q_Tablas.Where(New TUpper(New TField("A", "Tabla_Nombre")), 0, New TValue(pTable.ToUpper))
+                _Q_Tablas.Where(New TUpper(New TField("A", "Tabla_Nombre")), OperadoresFiltros.Igual, New TValue(pTable.ToUpper))
             End If
 
 
@@ -340,10 +340,10 @@ Public Class TSincronizacion
             _Q_Modify.SetValue("Tabla_Fec_Sincroniza", New TValue(pFecha))
             _Q_Modify.SetValue("Tabla_Consecutivo", New TValue(pConsecutivo))
 
-            _Q_Modify.Where(New TField("Emp_id"), 0, New TValue(pEmp_id))
-            _Q_Modify.Where(New TField("Suc_id"), 0, New TValue(pSuc_id))
-            _Q_Modify.Where(New TField("Caja_id"), 0, New TValue(pCaja_id))
-            _Q_Modify.Where(New TField("Tabla_Nombre"), 0, New TValue(pTable))
+            _Q_Modify.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Q_Modify.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            _Q_Modify.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
+            _Q_Modify.Where(New TField("Tabla_Nombre"), OperadoresFiltros.Igual, New TValue(pTable))
 
             If _Q_Modify.Execute() Then
 
@@ -400,10 +400,10 @@ Public Class TSincronizacion
 
             _Q_Modify.SetValue("Tabla_Consecutivo", New TValue(pConsecutivo))
 
-            _Q_Modify.Where(New TField("Emp_id"), 0, New TValue(pEmp_id))
-            _Q_Modify.Where(New TField("Suc_id"), 0, New TValue(pSuc_id))
-            _Q_Modify.Where(New TField("Caja_id"), 0, New TValue(pCaja_id))
-            _Q_Modify.Where(New TField("Tabla_Nombre"), 0, New TValue(pTable))
+            _Q_Modify.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Q_Modify.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            _Q_Modify.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
+            _Q_Modify.Where(New TField("Tabla_Nombre"), OperadoresFiltros.Igual, New TValue(pTable))
 
             If _Q_Modify.Execute() Then
 
@@ -629,11 +629,11 @@ Public Class TSincronizacion
             _Q_Encabezado.Selected(New TField("A", "Marca_Comercial_Id"))
             _Q_Encabezado.From(New TFrom("Apartado_Encabezado", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -695,11 +695,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle_Descuento", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -757,11 +757,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle_Impuestos", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -819,11 +819,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle_Promocion", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -881,11 +881,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle_Serie", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -962,11 +962,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -1024,11 +1024,11 @@ Public Class TSincronizacion
 
             _Q_Encabezado.From(New TFrom("Apartado_Detalle_Observacion", "A", True))
 
-            _Q_Encabezado.Where(New TField("A", "Emp_Id"), 0, New TValue(pEmp_Id))
-            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), 0, New TValue(pTipoDoc_Id))
-            _Q_Encabezado.Where(New TField("A", "Suc_Id"), 0, New TValue(pSuc_Id))
-            _Q_Encabezado.Where(New TField("A", "Caja_Id"), 0, New TValue(pCaja_Id))
-            _Q_Encabezado.Where(New TField("A", "Factura_Id"), 0, New TValue(pFactura_Id))
+            _Q_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Q_Encabezado.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+            _Q_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            _Q_Encabezado.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+            _Q_Encabezado.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
 
 
             If _Q_Encabezado.Open Then
@@ -1089,10 +1089,10 @@ Public Class TSincronizacion
         _Q_Datos.Selected(New TField("A", "Tabla_Fec_Sincroniza"))
         _Q_Datos.Selected(New TField("A", "Tabla_Consecutivo"))
         _Q_Datos.From(New TFrom("PV_Sincroniza_Tablas_Caja", "A", True))
-        _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TValue(_Emp_id))
-        _Q_Datos.Where(New TField("A", "Suc_id"), 0, New TValue(_Suc_id))
-        _Q_Datos.Where(New TField("A", "Caja_id"), 0, New TValue(_Caja_id))
-        _Q_Datos.Where(New TField("A", "Tabla_Nombre"), 0, New TValue(pTable))
+        _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+        _Q_Datos.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+        _Q_Datos.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Caja_id))
+        _Q_Datos.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Igual, New TValue(pTable))
 
         ' A failed lookup is not reported. The defaults above stay in effect and the pass
         ' continues.
@@ -1119,8 +1119,8 @@ Public Class TSincronizacion
         ' table never add this join.
         Dim _J_ListaPrecios As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B", True)
         With _J_ListaPrecios
-            .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), 0, New TField("B", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
         End With
 
         _Q_Datos.Clear()
@@ -1135,7 +1135,7 @@ Public Class TSincronizacion
             ' The active-for-sale filter is applied only on a first load. Later passes drop it, so
             ' articles deactivated since the last sync are still sent with their changed values.
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                _Q_Datos.Where(New TField("A", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("A", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "Articulo_Equivalente" Then
@@ -1145,7 +1145,7 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
 
@@ -1160,11 +1160,11 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TAsterisco("A"))
             _Q_Datos.From(New TFrom("Descuento_Venta", "A", True))
             _Q_Datos.From(New TFrom("Descuento_Venta_Proveedor", "B", True))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             ' The cutoff is the current local time one day back. For example, a run at 10:30
             ' compares against 10:30 of the previous day.
-            _Q_Datos.Where(New TField("A", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+            _Q_Datos.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
 
 
             If _Q_Datos.Open Then
@@ -1183,7 +1183,7 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "Articulo_x_Sucursal" Then
@@ -1192,9 +1192,9 @@ Public Class TSincronizacion
             ' first sync.
             Dim _J_Bodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "AxB", True)
             With _J_Bodega
-                .Where(New TField("A", "Emp_Id"), 0, New TField("AxB", "Emp_Id"))
-                .Where(New TField("A", "Suc_id"), 0, New TField("AxB", "Suc_Id"))
-                .Where(New TField("A", "Articulo_Id"), 0, New TField("AxB", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
+                .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_Id"))
             End With
 
             _Q_Datos.Selected(New TField(pTablaCampos))
@@ -1202,12 +1202,12 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
             ' The warehouse join is added after the optional Articulo join. The AxB alias keeps it
             ' apart from B.
             _Q_Datos.From(_J_Bodega)
-            _Q_Datos.Where(New TField("AxB", "Bodega_id"), 0, New TValue(_Bodega_id))
+            _Q_Datos.Where(New TField("AxB", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Bodega_id))
 
         ElseIf pTable.ToUpper = "Caja_Cierre".ToUpper Then
 
@@ -1215,10 +1215,10 @@ Public Class TSincronizacion
             ' no Fecha_Ult_Sinc column is added.
             _Q_Datos.Selected(New TAsterisco())
             _Q_Datos.From(New TFrom("Caja_Cierre", "A", True))
-            _Q_Datos.Where(New TField("A", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("A", "Suc_Id"), 0, New TValue(_Suc_id))
-            _Q_Datos.Where(New TField("A", "Caja_Id"), 0, New TValue(_Caja_id))
-            _Q_Datos.Where(New TField("A", "Cierre_Estado"), 0, New TValue("OPEN"))
+            _Q_Datos.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Caja_id))
+            _Q_Datos.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("OPEN"))
 
         ElseIf pTable = "Descuento_Venta" Then
 
@@ -1228,14 +1228,14 @@ Public Class TSincronizacion
             ' Listing the branch table in From, with equality conditions on its keys, keeps only
             ' discounts assigned to this company and branch.
             _Q_Datos.From(New TFrom("Descuento_Venta_Sucursal", "B", True))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 ' On a first sync, discounts past the cutoff are left out. Later syncs send them
                 ' so the register gets the change.
-                _Q_Datos.Where(New TField("A", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
 
@@ -1244,32 +1244,32 @@ Public Class TSincronizacion
             ' The branch table uses alias C here because B is taken by the Articulo join.
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "C", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("C", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("C", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
                 ' On a first sync the discount header is joined as D, so its end date can exclude
                 ' expired discounts.
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
 
             End If
             ' A filter on the left-joined table's columns drops rows that have no match. Unmatched
             ' rows carry NULL there, so only discounts assigned to this branch pass.
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("C", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("C", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         ElseIf pTable = "Descuento_Venta_Articulo_Excluido" Then
 
@@ -1277,164 +1277,164 @@ Public Class TSincronizacion
             ' article filter applies even on a first sync.
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
 
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Categoria" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Cliente" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Departamento" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Marca_Comercial" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Proveedor" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Descuento_Venta_Tarjetas" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Descuento_Id"), 0, New TField("B", "Descuento_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
                 With _J_Descuento
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Descuento_Id"), 0, New TField("D", "Descuento_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
                 End With
                 _Q_Datos.From(_J_Descuento)
-                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
 
@@ -1445,7 +1445,7 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "Marca_Comercial_x_Sucursal" Then
@@ -1454,11 +1454,11 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Marca_Comercial", "B", True))
-            _Q_Datos.Where(New TField("A", "Marca_Comercial_Id"), 0, New TField("B", "Marca_Comercial_Id"))
+            _Q_Datos.Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("B", "Marca_Comercial_Id"))
             ' Company is taken from Marca_Comercial and branch from the link table, so the brand
             ' and the branch row both have to match.
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("A", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
 
         ElseIf pTable = "Monedero_Plan_Articulos" Then
@@ -1468,7 +1468,7 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "Promocion_Cupon" Then
@@ -1477,19 +1477,19 @@ Public Class TSincronizacion
             ' and branch. On a first sync the coupon end date is also checked.
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("B", "Promocion_Cupon_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("B", "Promocion_Cupon_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                _Q_Datos.Where(New TField("A", "Promocion_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Promocion_Cupon_Articulo" Then
@@ -1498,27 +1498,27 @@ Public Class TSincronizacion
             ' sync.
             Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "C", True)
             With _J_Cupon_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("C", "Promocion_Cupon_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("C", "Promocion_Cupon_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
                 Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
                 With _J_Cupon
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("D", "Promocion_Cupon_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
                 End With
                 _Q_Datos.From(_J_Cupon)
-                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
             _Q_Datos.From(_J_Cupon_Sucursal)
-            _Q_Datos.Where(New TField("C", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("C", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
 
         ElseIf pTable = "Promocion_Cupon_Cliente" Then
@@ -1526,64 +1526,64 @@ Public Class TSincronizacion
 
             Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Cupon_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("B", "Promocion_Cupon_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Cupon_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
 
                 Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
                 With _J_Cupon
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("D", "Promocion_Cupon_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
                 End With
                 _Q_Datos.From(_J_Cupon)
-                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Promocion_Cupon_Tipo_Cliente" Then
 
             Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Cupon_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("B", "Promocion_Cupon_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Cupon_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
                 With _J_Cupon
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "Promocion_Cupon_Id"), 0, New TField("D", "Promocion_Cupon_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
                 End With
                 _Q_Datos.From(_J_Cupon)
-                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
         ElseIf pTable = "Promocion_Diaria" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Diaria_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                _Q_Datos.Where(New TField("A", "Promocion_Fecha_Final"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
             End If
 
 
@@ -1592,19 +1592,19 @@ Public Class TSincronizacion
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             ' Volume promotions are limited to active ones on a first sync only. Their range,
             ' client and client-type rows below have no first-sync filter at all.
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                _Q_Datos.Where(New TField("A", "Promocion_Activa"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("A", "Promocion_Activa"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
 
@@ -1612,43 +1612,43 @@ Public Class TSincronizacion
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         ElseIf pTable = "Promocion_Volumen_Cliente" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         ElseIf pTable = "Promocion_Volumen_Tipo_Cliente" Then
 
             Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
-                .Where(New TField("A", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
             End With
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(_J_Sucursal)
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         ElseIf pTable = "Promocion_Volumen_Articulo" Then
 
@@ -1659,13 +1659,13 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Promocion_Volumen_Sucursal", "B", True))
             _Q_Datos.From(New TFrom("Articulo", "C", True))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Promocion_Id"), 0, New TField("B", "Promocion_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("C", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Articulo_Id"), 0, New TField("C", "Articulo_Id"))
-            _Q_Datos.Where(New TField("C", "Articulo_Activo_Venta"), 0, New TValue(1))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
+            _Q_Datos.Where(New TField("C", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
 
         ElseIf pTable = "PV_Lista_Precios_Encabezado" Then
@@ -1676,8 +1676,8 @@ Public Class TSincronizacion
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 ' On a first sync only active price lists that pass the cutoff are sent. Their
                 ' detail rows use the same two conditions through the D join.
-                _Q_Datos.Where(New TField("A", "ListaP_Hasta"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
-                _Q_Datos.Where(New TField("A", "ListaP_Activa"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("A", "ListaP_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("A", "ListaP_Activa"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "PV_Lista_Precios_Detalle" Then
@@ -1687,16 +1687,16 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
                 _Q_Datos.From(_J_ListaPrecios)
-                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
                 Dim _J_Encab As New TJoin(TTipoJoin.LeftJoin, "PV_Lista_Precios_Encabezado", "D", True)
                 With _J_Encab
-                    .Where(New TField("A", "Emp_Id"), 0, New TField("D", "Emp_Id"))
-                    .Where(New TField("A", "ListaP_Id"), 0, New TField("D", "ListaP_Id"))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TField("D", "ListaP_Id"))
                 End With
                 _Q_Datos.From(_J_Encab)
-                _Q_Datos.Where(New TField("D", "ListaP_Hasta"), 4, New TValue(DateAndTime.Now.AddDays(-1)))
-                _Q_Datos.Where(New TField("D", "ListaP_Activa"), 0, New TValue(1))
+                _Q_Datos.Where(New TField("D", "ListaP_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(DateAndTime.Now.AddDays(-1)))
+                _Q_Datos.Where(New TField("D", "ListaP_Activa"), OperadoresFiltros.Igual, New TValue(1))
             End If
 
         ElseIf pTable = "Seg_Menu_Opciones_x_Usuario" Then
@@ -1707,11 +1707,11 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Seg_Sucursal_x_Usuario", "B", True))
             _Q_Datos.From(New TFrom("Seg_Usuario", "C", True))
-            _Q_Datos.Where(New TField("B", "Usuario_Id"), 0, New TField("A", "Usuario_Id"))
-            _Q_Datos.Where(New TField("A", "Usuario_Id"), 0, New TField("C", "Usuario_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
-            _Q_Datos.Where(New TField("A", "Modulo_Id"), 0, New TValue(2))
+            _Q_Datos.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
+            _Q_Datos.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("C", "Usuario_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(2))
 
         ElseIf pTable = "Seg_Menu_x_Usuario" Then
 
@@ -1721,13 +1721,13 @@ Public Class TSincronizacion
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Seg_Sucursal_x_Usuario", "B", True))
             _Q_Datos.From(New TFrom("Seg_Usuario", "C", True))
-            _Q_Datos.Where(New TField("B", "Usuario_Id"), 0, New TField("A", "Usuario_Id"))
-            _Q_Datos.Where(New TField("A", "Usuario_Id"), 0, New TField("C", "Usuario_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
-            _Q_Datos.Where(New TField("A", "Modulo_Id"), 0, New TValue(2))
-            _Q_Datos.Where(New TField("C", "Usuario_Cuenta_Deshabilitada"), 0, New TValue(False))
-            _Q_Datos.Where(New TField("C", "Usuario_Eliminado"), 0, New TValue(False))
+            _Q_Datos.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
+            _Q_Datos.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("C", "Usuario_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(2))
+            _Q_Datos.Where(New TField("C", "Usuario_Cuenta_Deshabilitada"), OperadoresFiltros.Igual, New TValue(False))
+            _Q_Datos.Where(New TField("C", "Usuario_Eliminado"), OperadoresFiltros.Igual, New TValue(False))
 
 
         ElseIf pTable = "Seg_Menu_x_Rol" Then
@@ -1735,7 +1735,7 @@ Public Class TSincronizacion
             ' Role menus are filtered by module only. Branch and company play no part.
             _Q_Datos.Selected(New TField(pTablaCampos))
             _Q_Datos.From(New TFrom(pTable, "A", True))
-            _Q_Datos.Where(New TField("A", "Modulo_Id"), 0, New TValue(2))
+            _Q_Datos.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(2))
 
         ElseIf pTable = "Seg_Usuario_x_Rol" Then
 
@@ -1744,8 +1744,8 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TField("distinct " & pTablaCampos))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Seg_Menu_x_Rol", "B", True))
-            _Q_Datos.Where(New TField("B", "Rol_Id"), 0, New TField("A", "Rol_Id"))
-            _Q_Datos.Where(New TField("B", "Modulo_Id"), 0, New TValue(2))
+            _Q_Datos.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("A", "Rol_Id"))
+            _Q_Datos.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(2))
 
 
         ElseIf pTable = "Seg_Usuario" Then
@@ -1756,9 +1756,9 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Seg_Sucursal_x_Usuario", "B", True))
-            _Q_Datos.Where(New TField("B", "Usuario_Id"), 0, New TField("A", "Usuario_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
 
         ElseIf pTable = "Seg_Sucursal_x_Usuario" Then
@@ -1767,9 +1767,9 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Seg_Usuario", "B", True))
-            _Q_Datos.Where(New TField("A", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("A", "Suc_Id"), 0, New TValue(_Suc_id))
-            _Q_Datos.Where(New TField("A", "Usuario_Id"), 0, New TField("B", "Usuario_Id"))
+            _Q_Datos.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
         ElseIf pTable = "Vendedor" Then
 
@@ -1777,10 +1777,10 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Vendedor_x_Sucursal", "B", True))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Vendedor_Id"), 0, New TField("B", "Vendedor_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("B", "Vendedor_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         ElseIf pTable = "Video_Programa" Then
 
@@ -1789,10 +1789,10 @@ Public Class TSincronizacion
             _Q_Datos.Selected(New TValue(_FechaUltimaSinc, "Fecha_Ult_Sinc"))
             _Q_Datos.From(New TFrom(pTable, "A", True))
             _Q_Datos.From(New TFrom("Video_Programa_x_Sucursal", "B", True))
-            _Q_Datos.Where(New TField("A", "Emp_id"), 0, New TField("B", "Emp_Id"))
-            _Q_Datos.Where(New TField("A", "Programa_Id"), 0, New TField("B", "Programa_Id"))
-            _Q_Datos.Where(New TField("B", "Emp_Id"), 0, New TValue(_Emp_id))
-            _Q_Datos.Where(New TField("B", "Suc_Id"), 0, New TValue(_Suc_id))
+            _Q_Datos.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Q_Datos.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TField("B", "Programa_Id"))
+            _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
+            _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
         Else
 
@@ -1817,17 +1817,17 @@ Public Class TSincronizacion
             For Each _Filtro In _PiecesFiltros
 
                 If _Filtro.ToUpper = "EMP_ID" Then
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(_Emp_id))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(_Emp_id))
                 ElseIf _Filtro.ToUpper = "SUC_ID" Then
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(_Suc_id))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(_Suc_id))
                 ElseIf _Filtro.ToUpper = "CAJA_ID" Then
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(_Caja_id))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(_Caja_id))
                 ElseIf _Filtro.ToUpper = "BODEGA_ID" Then
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(_Bodega_id))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(_Bodega_id))
                 ElseIf _Filtro.ToUpper = "MODULO_ID" Then
                     ' Module value 2 matches the value hard-coded in the Seg_ branches above.
                     ' Change them together.
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(2))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(2))
                 ElseIf _Filtro.ToUpper = "CLIENTE_MAYOREO" Then
 
                     ' Branch parameters are loaded only when this key appears in the list. When
@@ -1835,11 +1835,11 @@ Public Class TSincronizacion
                     ' column passes. Any other value filters the column by that value.
                     _Params.Load(_Emp_id, _Suc_id)
                     If _Params.Param.Tipo_Venta_Permitida <> "2" Then
-                        _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(_Params.Param.Tipo_Venta_Permitida))
+                        _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(_Params.Param.Tipo_Venta_Permitida))
                     End If
 
                 ElseIf _Filtro.ToUpper = "VENDEDOR_ACTIVO" Then
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(True))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(True))
                 ElseIf _Filtro.ToUpper = "CADENA_ID" Then
                     ' The chain id comes from the branch record for _Emp_id and _Suc_id, loaded
                     ' afresh for each entry.
@@ -1847,12 +1847,12 @@ Public Class TSincronizacion
                     oSuc.Col.Emp_Id = _Emp_id
                     oSuc.Col.Suc_Id = _Suc_id
                     oSuc.ListKey()
-                    _Q_Datos.Where(New TField("A", _Filtro), 0, New TValue(oSuc.Col.Cadena_Id))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Igual, New TValue(oSuc.Col.Cadena_Id))
                 Else
                     ' Any name not listed above is taken as a date column and compared with the
                     ' last sync date, using operator 2, the same operator used for the sequence
                     ' column. On a first sync that date is 1900/01/01.
-                    _Q_Datos.Where(New TField("A", _Filtro), 2, New TValue(_FechaUltimaSinc))
+                    _Q_Datos.Where(New TField("A", _Filtro), OperadoresFiltros.Mayor, New TValue(_FechaUltimaSinc))
                 End If
 
             Next
@@ -1868,7 +1868,7 @@ Public Class TSincronizacion
                 ' give a query capped at 500 rows. It is ordered by the sequence column and
                 ' filtered against 1200. On attempt 1 the filter value is 0, so batching starts
                 ' again from the lowest sequences.
-                _Q_Datos.Where(New TField("A", pNombre_Consecutivo), 2, New TValue(_Consecutivo))
+                _Q_Datos.Where(New TField("A", pNombre_Consecutivo), OperadoresFiltros.Mayor, New TValue(_Consecutivo))
                 ' A count covers every pending row, so it takes neither the cap nor the order.
                 If _ObtenerCantidad = False Then
                     ' Top is set only together with a named sequence column, so an unordered cap
