@@ -127,12 +127,12 @@ Partial Public Class TFacturaLinea
             ' Parameters are passed by position, and the client goes before the item, unlike
             ' the order of this method's arguments. Keep this order in step with the
             ' procedure.
-            SP.Param(New TValue(pEmp_id), 0)
-            SP.Param(New TValue(pSuc_id), 0)
-            SP.Param(New TValue(pBod_id), 0)
-            SP.Param(New TValue(pCliente_id), 0)
-            SP.Param(New TValue(pArt), 0)
-            SP.Param(New TValue(pCategoria_Id), 0)
+            SP.Param(New TValue(pEmp_id), TTipoParamSP.Input)
+            SP.Param(New TValue(pSuc_id), TTipoParamSP.Input)
+            SP.Param(New TValue(pBod_id), TTipoParamSP.Input)
+            SP.Param(New TValue(pCliente_id), TTipoParamSP.Input)
+            SP.Param(New TValue(pArt), TTipoParamSP.Input)
+            SP.Param(New TValue(pCategoria_Id), TTipoParamSP.Input)
 
             If SP.Execute Then
                 _Data.Tables.Add(SP.Data)
