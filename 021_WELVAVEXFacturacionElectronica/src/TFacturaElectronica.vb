@@ -424,8 +424,8 @@ Public Class TFacturaElectronica
         Datos.Tables.Add(Consulta_Factura_Impuestos(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
         ' Payment rows are loaded only for type 1, and return references only for types 3 and
         ' 5.
-        If pTipoDoc_Id = 1 Then Datos.Tables.Add(Consulta_Factura_FormaPago(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
-        If pTipoDoc_Id = 3 Or pTipoDoc_Id = 5 Then Datos.Tables.Add(Consulta_Factura_Devolucion(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
+        If pTipoDoc_Id = WELVAVEX.AccesoTablas.TTipoDoc.FacturaContado Then Datos.Tables.Add(Consulta_Factura_FormaPago(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
+        If pTipoDoc_Id = WELVAVEX.AccesoTablas.TTipoDoc.TiquetsCancelados Or pTipoDoc_Id = WELVAVEX.AccesoTablas.TTipoDoc.NotaCredito Then Datos.Tables.Add(Consulta_Factura_Devolucion(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_Id))
     End Sub
 
     Private Function Consulta_Factura_Encabezado(pEmp_id As Integer, pTipoDoc_Id As Integer, pSuc_id As Integer, pCaja_id As Integer, pFactura_Id As Integer, pOrigen As String) As DataTable

@@ -259,7 +259,7 @@ Public Class TFacturaElectronicaGUA
                 ' Credit notes (3 and 5) are sent only when the original document has a series.
                 ' With an empty series the method returns False without setting a new message.
                 ' With no Devolucion row, Rows(0) throws.
-                If pTipoDoc_Id = 3 Or pTipoDoc_Id = 5 Then
+                If pTipoDoc_Id = TTipoDoc.TiquetsCancelados Or pTipoDoc_Id = TTipoDoc.NotaCredito Then
                     If Datos.Tables("Devolucion").Rows(0).Item("Serie_Id_Factura") = "" Then
                         bfacturar = False
                     End If
@@ -1442,11 +1442,11 @@ Public Class TFacturaElectronicaGUA
         Datos.Tables.Add(Consulta_Factura_Servicios(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_id))
 
 
-        If pTipoDoc_Id = 1 Then
+        If pTipoDoc_Id = TTipoDoc.FacturaContado Then
             Datos.Tables.Add(Consulta_Factura_FormaPago(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_id))
         End If
 
-        If pTipoDoc_Id = 3 Or pTipoDoc_Id = 5 Then
+        If pTipoDoc_Id = TTipoDoc.TiquetsCancelados Or pTipoDoc_Id = TTipoDoc.NotaCredito Then
             Datos.Tables.Add(Consulta_Factura_Devolucion(pEmp_id, pTipoDoc_Id, pSuc_id, pCaja_id, pFactura_id))
         End If
 
