@@ -390,7 +390,7 @@ Public Class TEnvioCorreo
         Dim vDocumento As String
         ' The string is compared to numbers through VB conversion; types 3 and 5 are named as a
         ' return receipt.
-        If PTipoDocumento = 3 Or PTipoDocumento = 5 Then
+        If PTipoDocumento = TTipoDoc.Devolucion Or PTipoDocumento = TTipoDoc.Nota_Credito Then
             vDocumento = "Tiquete_Devolución"
         Else
             vDocumento = "Tiquete_Factura"

@@ -327,7 +327,7 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Dim _Nombre_Archivo As String
 
         ' Types 3 and 5 name the attachment as a return. All others are named as an invoice.
-        If PTipoDocumento = 3 Or PTipoDocumento = 5 Then
+        If PTipoDocumento = WELVAVEX.AccesoTablas.TTipoDoc.Devolucion Or PTipoDocumento = WELVAVEX.AccesoTablas.TTipoDoc.Nota_Credito Then
             _Nombre_Archivo = "Tiquete_Devolución"
         Else
             _Nombre_Archivo = "Tiquete_Factura"
