@@ -207,8 +207,8 @@ namespace WELVAVEX.Planillas
                         // zero totals.
                         cols = new TRegDetalleAdelantoCesantia
                         {
-                            Dias_Cesantia = (decimal)(_Data.Tables[0].Rows[0].Field<decimal?>("Dias_Cesantia") ?? 0m),
-                            Total_Cesantia = (decimal)(_Data.Tables[0].Rows[0].Field<decimal?>("Total_Cesantia") ?? 0m)
+                            Dias_Cesantia = _Data.Tables[0].Rows[0].Field<decimal?>("Dias_Cesantia") ?? 0m,
+                            Total_Cesantia = _Data.Tables[0].Rows[0].Field<decimal?>("Total_Cesantia") ?? 0m
                         };
 
                         return true;
@@ -260,17 +260,17 @@ namespace WELVAVEX.Planillas
         private TRegDetalleAdelantoCesantia Record_Col(DataRow pItem)
         {
             cols = new TRegDetalleAdelantoCesantia();
-            cols.Id = (int)pItem.Field<int>("Id");
-            cols.Empleado = (int)pItem.Field<int>("Empleado");
-            cols.Empresa = (int)pItem.Field<int>("Empresa");
-            cols.Dias_Cesantia = (decimal)pItem.Field<decimal>("Dias_Cesantia");
-            cols.Promedio_Salario = (decimal)pItem.Field<decimal>("Promedio_Salario");
-            cols.Total_Cesantia = (decimal)pItem.Field<decimal>("Total_Cesantia");
-            cols.Total_Salarios = (decimal)pItem.Field<decimal>("Total_Salarios");
+            cols.Id = pItem.Field<int>("Id");
+            cols.Empleado = pItem.Field<int>("Empleado");
+            cols.Empresa = pItem.Field<int>("Empresa");
+            cols.Dias_Cesantia = pItem.Field<decimal>("Dias_Cesantia");
+            cols.Promedio_Salario = pItem.Field<decimal>("Promedio_Salario");
+            cols.Total_Cesantia = pItem.Field<decimal>("Total_Cesantia");
+            cols.Total_Salarios = pItem.Field<decimal>("Total_Salarios");
             // Only the list query selects NomCompleto, so the single-record query leaves that
             // field unset.
             if (pItem.Table.Columns.Contains("NomCompleto"))
-                cols.NomCompleto = (string)pItem.Field<string>("NomCompleto");
+                cols.NomCompleto = pItem.Field<string>("NomCompleto");
             return cols;
         }
         #endregion

@@ -66,12 +66,12 @@ namespace WELVAVEX.Planillas
                     {
                         // Reads straight from the query result without adding it to _Data, and
                         // only the first matching row is kept.
-                        cols.Empleado = (int)tqResultado.Data.Rows[0].Field<int>("Empleado");
-                        cols.Empresa = (int)tqResultado.Data.Rows[0].Field<int>("Empresa");
+                        cols.Empleado = tqResultado.Data.Rows[0].Field<int>("Empleado");
+                        cols.Empresa = tqResultado.Data.Rows[0].Field<int>("Empresa");
                         // IndMontoPorc is stored as given, so the caller decides whether Valor is
                         // an amount or a percentage.
-                        cols.IndMontoPorc = (string)tqResultado.Data.Rows[0].Field<string>("IndMontoPorc");
-                        cols.Adelanto = (decimal)tqResultado.Data.Rows[0].Field<decimal>("Valor");
+                        cols.IndMontoPorc = tqResultado.Data.Rows[0].Field<string>("IndMontoPorc");
+                        cols.Adelanto = tqResultado.Data.Rows[0].Field<decimal>("Valor");
                         return true;
                     }
                     else

@@ -191,13 +191,13 @@ namespace WELVAVEX.Planillas
                         Clear();
                         _Data.Tables.Add(wProcedimiento.Data);
                         Cols = new TRegAguinaldo();
-                        Cols.Empresa = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("Empresa"));
-                        Cols.Empleado = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("Empleado"));
-                        Cols.TipoPlanilla = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("TipoPlanilla"));
-                        Cols.Ano = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("Ano"));
+                        Cols.Empresa = _Data.Tables[0].Rows[0].Field<int>("Empresa");
+                        Cols.Empleado = _Data.Tables[0].Rows[0].Field<int>("Empleado");
+                        Cols.TipoPlanilla = _Data.Tables[0].Rows[0].Field<int>("TipoPlanilla");
+                        Cols.Ano = _Data.Tables[0].Rows[0].Field<int>("Ano");
                         /* El campo Mes del resultado se usa en la columna Meses de la tabla de aguinaldos
                          ya que el campo Mes es parte de la llave primaria de esta tabla.*/
-                        Cols.Meses = Convert.ToInt32(_Data.Tables[0].Rows[0].Field<int>("Mes"));
+                        Cols.Meses = _Data.Tables[0].Rows[0].Field<int>("Mes");
                         // The procedure returns Acumulado and Monto as double; Field<double>
                         // throws on any other column type.
                         Cols.Acumulado = Convert.ToDecimal(_Data.Tables[0].Rows[0].Field<double>("Acumulado"));
@@ -364,16 +364,16 @@ namespace WELVAVEX.Planillas
         private TRegAguinaldo Record_Col(DataRow pItem)
         {
             Cols = new TRegAguinaldo();
-            Cols.Empresa = (int)pItem.Field<int>("Empresa");
-            Cols.Empleado = (int)pItem.Field<int>("Empleado");
-            Cols.TipoPlanilla = (int)pItem.Field<int>("TipoPlanilla");
-            Cols.Ano = (int)pItem.Field<int>("Ano");
-            Cols.Meses = (int)pItem.Field<int>("Meses");
-            Cols.Acumulado = (decimal)pItem.Field<decimal>("Acumulado");
-            Cols.Monto = (decimal)pItem.Field<decimal>("Monto");
-            Cols.Embargo = (decimal)pItem.Field<decimal>("Embargo");
-            Cols.Usuario_Modifica = (string)pItem.Field<string>("Usuario_Modifica");
-            Cols.Usuario_Fecha_Actualiza = (DateTime)pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
+            Cols.Empresa = pItem.Field<int>("Empresa");
+            Cols.Empleado = pItem.Field<int>("Empleado");
+            Cols.TipoPlanilla = pItem.Field<int>("TipoPlanilla");
+            Cols.Ano = pItem.Field<int>("Ano");
+            Cols.Meses = pItem.Field<int>("Meses");
+            Cols.Acumulado = pItem.Field<decimal>("Acumulado");
+            Cols.Monto = pItem.Field<decimal>("Monto");
+            Cols.Embargo = pItem.Field<decimal>("Embargo");
+            Cols.Usuario_Modifica = pItem.Field<string>("Usuario_Modifica");
+            Cols.Usuario_Fecha_Actualiza = pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
             
             return Cols;
         }
@@ -398,7 +398,7 @@ namespace WELVAVEX.Planillas
                         _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(storeProcedureTrans.Data);
                     // Throws when the procedure returns no rows; the catch turns that into -1.
-                    Siguiente = (int)storeProcedureTrans.Data.Rows[0].Field<int>(0);
+                    Siguiente = storeProcedureTrans.Data.Rows[0].Field<int>(0);
                 }
                 else
                 {

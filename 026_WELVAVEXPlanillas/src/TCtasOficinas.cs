@@ -705,24 +705,24 @@ namespace WELVAVEX.Planillas
 
             // Only Listar_CtasOficinasContables selects DebeGuardar. For rows from other queries
             // it defaults to -1, the same value that query gives when no mapping is stored.
-            Cols.DebeGuardar = pItem.Table.Columns.Contains("DebeGuardar") ? (int)pItem.Field<int>("DebeGuardar") : -1;
+            Cols.DebeGuardar = pItem.Table.Columns.Contains("DebeGuardar") ? pItem.Field<int>("DebeGuardar") : -1;
 
 
             // The Centro_Costo2..5 columns and their Str/Nom texts are read only when the result
             // set has them. Missing ids default to 0 and missing texts to "", unlike the -1 used
             // for an absent mapping.
-            Cols.Centro_Costo2 = pItem.Table.Columns.Contains("Centro_Costo2") ? (int)pItem.Field<int>("Centro_Costo2") : 0;
-            Cols.Centro_Costo3 = pItem.Table.Columns.Contains("Centro_Costo3") ? (int)pItem.Field<int>("Centro_Costo3") : 0;
-            Cols.Centro_Costo4 = pItem.Table.Columns.Contains("Centro_Costo4") ? (int)pItem.Field<int>("Centro_Costo4") : 0;
-            Cols.Centro_Costo5 = pItem.Table.Columns.Contains("Centro_Costo5") ? (int)pItem.Field<int>("Centro_Costo5") : 0;
-            Cols.Centro_CostoStr2 = pItem.Table.Columns.Contains("Centro_CostoStr2") ? (string)pItem.Field<string>("Centro_CostoStr2") : "";
-            Cols.Centro_CostoNom2 = pItem.Table.Columns.Contains("Centro_CostoNom2") ? (string)pItem.Field<string>("Centro_CostoNom2") : "";
-            Cols.Centro_CostoStr3 = pItem.Table.Columns.Contains("Centro_CostoStr3") ? (string)pItem.Field<string>("Centro_CostoStr3") : "";
-            Cols.Centro_CostoNom3 = pItem.Table.Columns.Contains("Centro_CostoNom3") ? (string)pItem.Field<string>("Centro_CostoNom3") : "";
-            Cols.Centro_CostoStr4 = pItem.Table.Columns.Contains("Centro_CostoStr4") ? (string)pItem.Field<string>("Centro_CostoStr4") : "";
-            Cols.Centro_CostoNom4 = pItem.Table.Columns.Contains("Centro_CostoNom4") ? (string)pItem.Field<string>("Centro_CostoNom4") : "";
-            Cols.Centro_CostoStr5 = pItem.Table.Columns.Contains("Centro_CostoStr5") ? (string)pItem.Field<string>("Centro_CostoStr5") : "";
-            Cols.Centro_CostoNom5 = pItem.Table.Columns.Contains("Centro_CostoNom5") ? (string)pItem.Field<string>("Centro_CostoNom5") : "";
+            Cols.Centro_Costo2 = pItem.Table.Columns.Contains("Centro_Costo2") ? pItem.Field<int>("Centro_Costo2") : 0;
+            Cols.Centro_Costo3 = pItem.Table.Columns.Contains("Centro_Costo3") ? pItem.Field<int>("Centro_Costo3") : 0;
+            Cols.Centro_Costo4 = pItem.Table.Columns.Contains("Centro_Costo4") ? pItem.Field<int>("Centro_Costo4") : 0;
+            Cols.Centro_Costo5 = pItem.Table.Columns.Contains("Centro_Costo5") ? pItem.Field<int>("Centro_Costo5") : 0;
+            Cols.Centro_CostoStr2 = pItem.Table.Columns.Contains("Centro_CostoStr2") ? pItem.Field<string>("Centro_CostoStr2") : "";
+            Cols.Centro_CostoNom2 = pItem.Table.Columns.Contains("Centro_CostoNom2") ? pItem.Field<string>("Centro_CostoNom2") : "";
+            Cols.Centro_CostoStr3 = pItem.Table.Columns.Contains("Centro_CostoStr3") ? pItem.Field<string>("Centro_CostoStr3") : "";
+            Cols.Centro_CostoNom3 = pItem.Table.Columns.Contains("Centro_CostoNom3") ? pItem.Field<string>("Centro_CostoNom3") : "";
+            Cols.Centro_CostoStr4 = pItem.Table.Columns.Contains("Centro_CostoStr4") ? pItem.Field<string>("Centro_CostoStr4") : "";
+            Cols.Centro_CostoNom4 = pItem.Table.Columns.Contains("Centro_CostoNom4") ? pItem.Field<string>("Centro_CostoNom4") : "";
+            Cols.Centro_CostoStr5 = pItem.Table.Columns.Contains("Centro_CostoStr5") ? pItem.Field<string>("Centro_CostoStr5") : "";
+            Cols.Centro_CostoNom5 = pItem.Table.Columns.Contains("Centro_CostoNom5") ? pItem.Field<string>("Centro_CostoNom5") : "";
 
             return Cols;
         }

@@ -391,7 +391,7 @@ namespace WELVAVEX.Planillas
             Cols.Activo = pItem.Field<bool>("Activo");
             // Area must be a non-null int column. Field<int> throws InvalidCastException on
             // DBNull.
-            Cols.Areaid = (int) pItem.Field<int>("Area");
+            Cols.Areaid = pItem.Field<int>("Area");
             Cols.DepartamentoId = pItem.Field<string>("Departamento");
             return Cols;
         }
@@ -488,7 +488,7 @@ namespace WELVAVEX.Planillas
                     if (DBNull.Value == Sentencia.Data.Rows[0]["Maximo"]) return 1;
                     // The column is read as short to match the SMALLINT conversion, and then
                     // widened to int by the + 1.
-                    return (short)Sentencia.Data.Rows[0].Field<short>("Maximo") + 1;
+                    return Sentencia.Data.Rows[0].Field<short>("Maximo") + 1;
                 }
                 return 1;
             }

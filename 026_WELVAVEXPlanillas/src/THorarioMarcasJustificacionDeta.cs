@@ -438,7 +438,7 @@ namespace WELVAVEX.Planillas
                     if (System.DBNull.Value == query.Data.Rows[0]["Maximo"])
                         return 1;
                     else
-                      return ((short)(query.Data.Rows[0].Field<short>("Maximo"))) + 1;
+                      return query.Data.Rows[0].Field<short>("Maximo") + 1;
                 }
                 else
                 {

@@ -360,7 +360,7 @@ namespace WELVAVEX.Planillas
             this.Cols.Empresa = pItem.Field<int>("Empresa");
             // The Field<T> reads throw on a DBNull value or a type mismatch. That exception
             // reaches the caller's catch block, which returns false.
-            this.Cols.Empleado = Convert.ToInt32(pItem.Field<int>("Empleado"));
+            this.Cols.Empleado = pItem.Field<int>("Empleado");
             this.Cols.TipoPlanilla = pItem.Field<int>("TipoPlanilla");
             this.Cols.NumNomina = pItem.Field<int>("NumNomina");
             this.Cols.TipoCheque = pItem.Field<int>("TipoCheque");
@@ -368,7 +368,7 @@ namespace WELVAVEX.Planillas
             this.Cols.CtaContable = pItem.Field<int>("CtaContable");
             this.Cols.Descripcion = pItem.Field<string>("Descripcion");
             this.Cols.Credito = pItem.Field<Boolean>("Credito");
-            this.Cols.Monto = Convert.ToDecimal(pItem.Field<decimal>("Monto"));
+            this.Cols.Monto = pItem.Field<decimal>("Monto");
             this.Cols.Centro_Costo = pItem.Field<int>("Centro_Costo");
             // The four extra cost centres default to 0 when the result table has no such column,
             // so row sets without them still load. Centro_Costo itself has no such fallback and is
@@ -401,7 +401,7 @@ namespace WELVAVEX.Planillas
                     _Data.Tables.Add(Script.Data);
                     // If the procedure returns no rows, Rows[0] throws and the method returns -1.
                     // A DBNull value in the first column throws in the same way.
-                    Result = Convert.ToInt32(Script.Data.Rows[0].Field<Int32>(0));
+                    Result = Script.Data.Rows[0].Field<Int32>(0);
                 }
                 else
                 {

@@ -151,7 +151,7 @@ namespace WELVAVEX.Planillas
                     {
                         _Eof = false;
                         Clear();
-                        _Data.Tables.Add(((TSql)pQ).Data);
+                        _Data.Tables.Add(pQ.Data);
                         Record_Load();
                         return true;
                     }

@@ -315,15 +315,15 @@ namespace WELVAVEX.Planillas
         private TRegPuestos Record_Col(DataRow pItem)
         {
             Cols = new TRegPuestos();
-            Cols.id = (int)pItem.Field<int>("id");
+            Cols.id = pItem.Field<int>("id");
             Cols.Descripcion = pItem.Field<string>("Descripcion");
-            Cols.SalMinimo = (decimal)pItem.Field<decimal>("SalMinimo");
-            Cols.SalMaximo = (decimal)pItem.Field<decimal>("SalMaximo");
-            Cols.CodINS = (int)pItem.Field<int>("CodINS");
-            Cols.CodCCSS = (int)pItem.Field<int>("CodCCSS");
+            Cols.SalMinimo = pItem.Field<decimal>("SalMinimo");
+            Cols.SalMaximo = pItem.Field<decimal>("SalMaximo");
+            Cols.CodINS = pItem.Field<int>("CodINS");
+            Cols.CodCCSS = pItem.Field<int>("CodCCSS");
             Cols.Usuario_Modifica = pItem.Field<string>("Usuario_Modifica");
-            Cols.Usuario_Fecha_Actualiza = (DateTime)pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
-            Cols.Dias_Vacaciones_Acumulados = (double)pItem.Field<double>("Dias_Vacaciones_Acumulados");
+            Cols.Usuario_Fecha_Actualiza = pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
+            Cols.Dias_Vacaciones_Acumulados = pItem.Field<double>("Dias_Vacaciones_Acumulados");
             return Cols;
         }
 
@@ -350,7 +350,7 @@ namespace WELVAVEX.Planillas
                     _Data.Tables.Add(spMax.Data);
                     // Takes the first column of the first row. An empty result throws here, and
                     // the catch returns -1.
-                    _NextRec = (int)spMax.Data.Rows[0].Field<int>(0);
+                    _NextRec = spMax.Data.Rows[0].Field<int>(0);
                 }
                 else
                 {

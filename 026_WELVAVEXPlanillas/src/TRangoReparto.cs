@@ -279,12 +279,12 @@ namespace WELVAVEX.Planillas
         private TRegRangoReparto Record_Col(DataRow pItem)
         {
             Cols = new TRegRangoReparto();
-            Cols.Empresa = (int)pItem.Field<int>("Empresa");
+            Cols.Empresa = pItem.Field<int>("Empresa");
             Cols.Tipo = pItem.Field<string>("Tipo");
-            Cols.Desde = (decimal)pItem.Field<decimal>("Desde");
-            Cols.Hasta = (decimal)pItem.Field<decimal>("Hasta");
-            Cols.Porcentaje = (decimal)pItem.Field<decimal>("Porcentaje");
-            Cols.Consecutivo = (int)pItem.Field<int>("Consecutivo");
+            Cols.Desde = pItem.Field<decimal>("Desde");
+            Cols.Hasta = pItem.Field<decimal>("Hasta");
+            Cols.Porcentaje = pItem.Field<decimal>("Porcentaje");
+            Cols.Consecutivo = pItem.Field<int>("Consecutivo");
             return Cols;
         }
 
@@ -308,7 +308,7 @@ namespace WELVAVEX.Planillas
                         _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(spMax.Data);
                     // An empty result set throws on Rows[0], and the catch turns that into -1.
-                    _NextRec = (int)spMax.Data.Rows[0].Field<int>(0);
+                    _NextRec = spMax.Data.Rows[0].Field<int>(0);
                 }
                 else
                 {

@@ -255,12 +255,12 @@ namespace WELVAVEX.Planillas
         private TRegRangosEmbargo Record_Col(DataRow pItem)
         {
             Cols = new TRegRangosEmbargo();
-            Cols.Desde = (decimal)pItem.Field<decimal>("Desde");
-            Cols.Hasta = (decimal)pItem.Field<decimal>("Hasta");
-            Cols.Porcentaje = (decimal)pItem.Field<decimal>("Porcentaje");
+            Cols.Desde = pItem.Field<decimal>("Desde");
+            Cols.Hasta = pItem.Field<decimal>("Hasta");
+            Cols.Porcentaje = pItem.Field<decimal>("Porcentaje");
             Cols.Usuario_Modifica = pItem.Field<string>("Usuario_Modifica");
-            Cols.Usuario_Fecha_Actualiza = (DateTime)pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
-            Cols.Consecutivo = (int)pItem.Field<int>("Consecutivo");
+            Cols.Usuario_Fecha_Actualiza = pItem.Field<DateTime>("Usuario_Fecha_Actualiza");
+            Cols.Consecutivo = pItem.Field<int>("Consecutivo");
             return Cols;
         }
 
@@ -284,7 +284,7 @@ namespace WELVAVEX.Planillas
                         _Data.Tables.Remove("Consecutivo");
                     _Data.Tables.Add(spMax.Data);
                     // If the procedure returns no rows, Rows[0] throws and the catch returns -1.
-                    _NextRec = (int)spMax.Data.Rows[0].Field<int>(0);
+                    _NextRec = spMax.Data.Rows[0].Field<int>(0);
                 }
                 else
                 {

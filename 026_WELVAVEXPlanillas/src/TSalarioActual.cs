@@ -182,21 +182,21 @@ namespace WELVAVEX.Planillas
 						// Clearing first makes the freshly opened result the only table, so
 						// Tables[0] in Record_Load refers to it.
 						Clear();
-						_Data.Tables.Add(((TSql)Query).Data);
+						_Data.Tables.Add(Query.Data);
 						Record_Load();
 						return true;
 					}
 					else
 					{
 						Metodos.Save_Msg(this, "No se encontró el registro", "ListKey");
-						base.MsgError = ((TSql)Query).MSG_Error;
+						base.MsgError = Query.MSG_Error;
 						return false;
 					}
 				}
 				else
 				{
-					Metodos.Save_Msg(this, ((TSql)Query).MSG_Error, "ListKey");
-					base.MsgError = ((TSql)Query).MSG_Error;
+					Metodos.Save_Msg(this, Query.MSG_Error, "ListKey");
+					base.MsgError = Query.MSG_Error;
 					return false;
 				}
 			}
@@ -320,7 +320,7 @@ namespace WELVAVEX.Planillas
 						// Clearing first keeps Tables[0] pointing at this query's result rather
 						// than an earlier one.
 						Clear();
-						_Data.Tables.Add(((TSql)Query).Data);
+						_Data.Tables.Add(Query.Data);
 						Record_Load_List();
 						return true;
 					}
@@ -334,8 +334,8 @@ namespace WELVAVEX.Planillas
 				}
 				else
 				{
-					Metodos.Save_Msg(this, ((TSql)Query).MSG_Error, "Listar");
-					base.MsgError = ((TSql)Query).MSG_Error;
+					Metodos.Save_Msg(this, Query.MSG_Error, "Listar");
+					base.MsgError = Query.MSG_Error;
 					return false;
 				}
 			}
