@@ -667,10 +667,10 @@ namespace WELVAVEX.ControlBusiness
                             {
                                 pIngded.IngresoDeduccion = _RowParam.HorasExtraRM;
                                 pIngded.Porcentaje = 150;
-                                pIngded.Cantidad = (decimal)pControl.HorasExtra;
+                                pIngded.Cantidad = pControl.HorasExtra;
                                 // Overtime is paid at 150% of the hourly wage. Example: 4 hours at
                                 // SalHora 10 gives 4 * (10 * 1.5) = 60.
-                                pIngded.Monto = (decimal)(pControl.HorasExtra * (pControl.SalHora * (decimal)1.5));
+                                pIngded.Monto = pControl.HorasExtra * (pControl.SalHora * (decimal)1.5);
                                 _IngDedTemporales.Cols = pIngded;
                                 result = Procesar_IngresoDeduccionTempral(ref pIngded, ref _IngDedTemporales);
                                 // The helper returns an empty string on success. Any text is an
@@ -689,8 +689,8 @@ namespace WELVAVEX.ControlBusiness
                                 // negative amount, so the item reduces pay even though Tipo stays
                                 // "I". Example: 5 hours at SalHora 10 gives -50.
                                 pIngded.Porcentaje = -100;
-                                pIngded.Cantidad = (decimal)pControl.HorasNoLab;
-                                pIngded.Monto = (decimal)(pControl.HorasNoLab * pControl.SalHora * -1);
+                                pIngded.Cantidad = pControl.HorasNoLab;
+                                pIngded.Monto = pControl.HorasNoLab * pControl.SalHora * -1;
                                 _IngDedTemporales.Cols = pIngded;
                                 result = Procesar_IngresoDeduccionTempral(ref pIngded, ref _IngDedTemporales);
                                 if (result.Trim().Length > 0)
@@ -703,10 +703,10 @@ namespace WELVAVEX.ControlBusiness
                             {
                                 pIngded.IngresoDeduccion = _RowParam.HorasDoblesRM;
                                 pIngded.Porcentaje = 200;
-                                pIngded.Cantidad = (decimal)pControl.HorasDobles;
+                                pIngded.Cantidad = pControl.HorasDobles;
                                 // Double time is paid at 200% of the hourly wage. Example: 3 hours
                                 // at SalHora 10 gives 60.
-                                pIngded.Monto = (decimal)(pControl.HorasDobles * pControl.SalHora * 2);
+                                pIngded.Monto = pControl.HorasDobles * pControl.SalHora * 2;
                                 _IngDedTemporales.Cols = pIngded;
                                 result = Procesar_IngresoDeduccionTempral(ref pIngded, ref _IngDedTemporales);
                                 if (result.Trim().Length > 0)

@@ -134,7 +134,7 @@ namespace WELVAVEX.ControlBusiness
                     {
                         SalarioBase = v.SalarioBase;
                         SalarioExt = v.Salario_Base_Extranjera;
-                        int Moneda = (int)v.Moneda_Salario;
+                        int Moneda = v.Moneda_Salario;
                         // The untouched local salary is kept here so that the raise record stores
                         // the salary before this change as SalarioAnterior.
                         SalarioBase2 = v.SalarioBase;

@@ -20,7 +20,7 @@ namespace WELVAVEX.ControlBusiness
             vPosi = pCuenta.LastIndexOf('-');
             vPosi = vPosi >= 0 ? vPosi : 0;
             vPadre = pCuenta.Substring(0, vPosi);
-            return vPadre.ToString();
+            return vPadre;
         }
         public static decimal ObtenerSaldoPeriodo(WELVAVEX.AccesoTablas.TRegCatalogo pCuenta, DateTime pPeriodo)
         {

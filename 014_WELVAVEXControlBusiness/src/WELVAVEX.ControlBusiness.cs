@@ -765,7 +765,7 @@ namespace WELVAVEX.ControlBusiness
                         _CBNotasAux.Cols.Fecha = item.Fecha;
                         // The note header stores the amount as decimal, while its detail lines
                         // below are converted to double.
-                        _CBNotasAux.Cols.Monto = Convert.ToDecimal(item.Monto);
+                        _CBNotasAux.Cols.Monto = item.Monto;
                         _CBNotasAux.Cols.Concepto = item.Concepto.Length > 255 ? item.Concepto.Substring(0, 255) : item.Concepto;
                         _CBNotasAux.Cols.Terminado = false;
                         _CBNotasAux.Cols.Modulo = pModulo;
