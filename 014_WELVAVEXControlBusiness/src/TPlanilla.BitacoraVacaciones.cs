@@ -322,8 +322,7 @@ namespace WELVAVEX.ControlBusiness
                 }
             }
 
-            string _Mensaje = FormaPago;
-            return _Mensaje;
+            return FormaPago;
         }
 
         /// <summary>
