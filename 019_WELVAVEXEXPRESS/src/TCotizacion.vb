@@ -101,9 +101,9 @@ Public Class TCotizacion
             If Borrar_Detalle() Then
                 _SQL = New TDelete(_Transaccion.Conexion)
                 _SQL.Table = "Exp_Cotizacion_Encabezado"
-                _SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-                _SQL.Where(New TField("CC_id"), 0, New TValue(_Cols.CC_Id))
-                _SQL.Where(New TField("Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+                _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _SQL.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+                _SQL.Where(New TField("Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
 
                 If _SQL.Execute() Then
                     Return True
@@ -142,9 +142,9 @@ Public Class TCotizacion
             _SQL.Selected(New TField("A", "Cotizacion_Fec_ingreso"))
             _SQL.Selected(New TField("A", "Agencia_Id"))
             _SQL.From(New TFrom("Exp_Cotizacion_Encabezado", "A"))
-            _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
-            _SQL.Where(New TField("A", "Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            _SQL.Where(New TField("A", "Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
             'Open
             If _SQL.Open Then
                 If _SQL.RowCount > 0 Then
@@ -204,9 +204,9 @@ Public Class TCotizacion
             _SQL.Selected(New TField("A", "Cotizacion_Telefono"))
             _SQL.Selected(New TField("A", "Cotizacion_Fec_ingreso"))
             _SQL.From(New TFrom("Exp_Cotizacion_Encabezado", "A"))
-            _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
-            _SQL.Where(New TField("A", "Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            _SQL.Where(New TField("A", "Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
 
 
             ' Open Recordset
@@ -431,17 +431,17 @@ Public Class TCotizacion
             SQLAux.From(New TFrom("PV_Prefactura_Detalle", "A"))
             SQLAux.From(New TFrom("Articulo", "B"))
             SQLAux.From(New TFrom("Articulo_x_Bodega", "C"))
-            SQLAux.Where(New TField("A", "Emp_Id"), 0, New TValue(pPedidoWeb.Col.Emp_Id))
-            SQLAux.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
-            SQLAux.Where(New TField("A", "Prefactura_Id"), 0, New TValue(pPrefactura_Id))
+            SQLAux.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pPedidoWeb.Col.Emp_Id))
+            SQLAux.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            SQLAux.Where(New TField("A", "Prefactura_Id"), OperadoresFiltros.Igual, New TValue(pPrefactura_Id))
 
-            SQLAux.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            SQLAux.Where(New TField("B", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+            SQLAux.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQLAux.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            SQLAux.Where(New TField("C", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            SQLAux.Where(New TField("C", "CC_id"), 0, New TField("A", "CC_id"))
-            SQLAux.Where(New TField("C", "Suc_Id"), 0, New TValue(pPedidoWeb.Col.Suc_Id))
-            SQLAux.Where(New TField("C", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+            SQLAux.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQLAux.Where(New TField("C", "CC_id"), OperadoresFiltros.Igual, New TField("A", "CC_id"))
+            SQLAux.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pPedidoWeb.Col.Suc_Id))
+            SQLAux.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Dim Linea As Integer = 1
             If SQLAux.Open Then
@@ -472,10 +472,10 @@ Public Class TCotizacion
                     _SQL.Selected(fAxP_Monto_Estiba)
 
                     _SQL.From(New TFrom("Articulo_x_Proveedor_Agencia", True))
-                    _SQL.Where(New TField("Emp_Id"), 0, New TValue(Col.Emp_Id))
-                    _SQL.Where(New TField("Prov_Id"), 0, New TValue(pCotizacion_Cliente))
-                    _SQL.Where(New TField("Agencia_Id"), 0, New TValue(pAgenciaCotizacion_Cliente))
-                    _SQL.Where(New TField("Articulo_Id"), 0, New TValue(lnPrefactura("Articulo_Id")))
+                    _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+                    _SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(pCotizacion_Cliente))
+                    _SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgenciaCotizacion_Cliente))
+                    _SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(lnPrefactura("Articulo_Id")))
 
                     If _SQL.Open Then
                         ' No new line is built when the article has no price row for this client
@@ -624,7 +624,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Html", "Html"))
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
-            SQL.Where(New TField("A", "Email_Tipo"), 0, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
+            SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
             ' Only sections above 3 are used here. ConstruirHTML3 reads every section but renders
             ' only 1, 2 and 3, so each builder covers its own range.
             SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Mayor_Que, New TValue(3))
@@ -738,7 +738,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Html", "Html"))
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
-            SQL.Where(New TField("A", "Email_Tipo"), 0, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
+            SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
 
@@ -878,7 +878,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Html", "Html"))
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
-            SQL.Where(New TField("A", "Email_Tipo"), 0, New TValue(4))
+            SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(4))
             SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Diferente, New TValue(4))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
@@ -1017,7 +1017,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Html", "Html"))
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
-            SQL.Where(New TField("A", "Email_Tipo"), 0, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
+            SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
             SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Diferente, New TValue(4))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
@@ -1217,19 +1217,19 @@ Public Class TCotizacion
             SQL.From(New TFrom("Exp_Cotizacion_Detalle", "A"))
             SQL.From(New TFrom("Articulo_Info", "B"))
             SQL.From(New TFrom("Articulo_X_Proveedor_Agencia", "C"))
-            SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
-            SQL.Where(New TField("A", "Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            SQL.Where(New TField("A", "Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
 
-            SQL.Where(New TField("B", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            SQL.Where(New TField("B", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            SQL.Where(New TField("C", "Emp_Id"), 0, New TField("A", "Emp_Id"))
-            SQL.Where(New TField("C", "Articulo_Id"), 0, New TField("A", "Articulo_Id"))
+            SQL.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQL.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' This reads from Encabezado row 0, so the header must be loaded before this method
             ' runs.
-            SQL.Where(New TField("C", "Agencia_Id"), 0, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
-            SQL.Where(New TField("C", "Prov_Id"), 0, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Cotizacion_Cliente")))
+            SQL.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
+            SQL.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Data.Tables("Encabezado").Rows(0).Item("Cotizacion_Cliente")))
 
             If SQL.Open Then
                 SQL.Data.TableName = "Detalle"
@@ -1361,9 +1361,9 @@ Public Class TCotizacion
             _SQL.SetValue("Cotizacion_Contacto", New TValue(LnEncabezado("Cotizacion_Contacto")))
             _SQL.SetValue("Cotizacion_Fec_ingreso", New TValue(LnEncabezado("Cotizacion_Fec_ingreso")))
             _SQL.SetValue("Agencia_Id", New TValue(LnEncabezado("Agencia_Id")))
-            _SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("CC_id"), 0, New TValue(_Cols.CC_Id))
-            _SQL.Where(New TField("Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            _SQL.Where(New TField("Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
 
             If _SQL.Execute() Then
                 Return True
@@ -1399,9 +1399,9 @@ Public Class TCotizacion
         Try
             Dim _SQL As New TDelete(_Transaccion.Conexion)
             _SQL.Table = "Exp_Cotizacion_Detalle"
-            _SQL.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("CC_id"), 0, New TValue(_Cols.CC_Id))
-            _SQL.Where(New TField("Cotizacion_Id"), 0, New TValue(_Cols.Cotizacion_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            _SQL.Where(New TField("Cotizacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cotizacion_Id))
 
             If _SQL.Execute() Then
                 Return True
@@ -1446,8 +1446,8 @@ Public Class TCotizacion
         Dim _SQL As New TQuery(_Transaccion.Conexion)
         _SQL.Selected(New TMax(New TField("A", "Cotizacion_Id"), "Maximo"))
         _SQL.From(New TFrom("Exp_Cotizacion_Encabezado", "A"))
-        _SQL.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-        _SQL.Where(New TField("A", "CC_id"), 0, New TValue(_Cols.CC_Id))
+        _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        _SQL.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
 
         If _SQL.Open Then
             ' With no quotes yet for the pair, MAX returns NULL, so numbering starts at 1.
