@@ -79,8 +79,8 @@ Public Class TDashSucursal
             Dim Sql As New TUpdate(_Transaccion.Conexion)
             Sql.Table = "Sucursal"
             Valores(Sql)
-            Sql.Where(New TField("Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            Sql.Where(New TField("Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             If Sql.Execute Then
                 _RowAfected = Sql.RowAfected
                 Return True
@@ -109,8 +109,8 @@ Public Class TDashSucursal
             Dim Sql As New TQuery(_Transaccion.Conexion)
             Sql.Selected(New TAsterisco())
             Sql.From(New TFrom("Sucursal", "A", True))
-            Sql.Where(New TField("A", "Emp_Id"), 0, New TValue(_Cols.Emp_Id))
-            Sql.Where(New TField("A", "Suc_Id"), 0, New TValue(_Cols.Suc_Id))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             If Not Sql.Open Then
                 _MsgError = Sql.MSG_Error
                 Return False
