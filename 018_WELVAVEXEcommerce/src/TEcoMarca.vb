@@ -163,9 +163,9 @@ Public Class TEcoMarca
             pSql.Selected(New TField("A", "Marca_Estado", "Estado"))
             pSql.From(New TFrom("Eco_Marca", "A", True))
             pSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            If Param.TipoFiltro = 1 Then
+            If Param.TipoFiltro = TParam.Nombre Then
                 pSql.Where(New TField("A", "Marca_Nombre"), OperadoresFiltros.Que_Empiecen_Con, New TConjunto(Param.Nombre))
-            ElseIf Param.TipoFiltro = 0 Then
+            ElseIf Param.TipoFiltro = TParam.Codigo Then
                 pSql.Where(New TField("A", "Marca_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
             pSql.OrdenBy(New TField("A", "Marca_Nombre"), TipoOrden.Ascendente)

@@ -219,9 +219,9 @@ Public Class TEcoPromocion
     Public Function ListFiltro(ByVal Param As ParamFilter) As List(Of TRegEcoPromocion)
         _Cols.Emp_Id = Param.Empresa
         Dim Tabla As TQuery = Consulta()
-        If Param.TipoFiltro = 1 Then
+        If Param.TipoFiltro = TParam.Nombre Then
             Tabla.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Que_Empiecen_Con, New TConjunto(Param.Nombre))
-        ElseIf Param.TipoFiltro = 0 Then
+        ElseIf Param.TipoFiltro = TParam.Codigo Then
             Tabla.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
         End If
         Tabla.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.Ascendente)
