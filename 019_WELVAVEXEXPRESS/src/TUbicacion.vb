@@ -292,7 +292,7 @@ Public Class TUbicacion
       ' MAX over zero matching rows yields a single row with DBNull. That case starts numbering
       ' at 1.
       If (IsDBNull(Ocmd.Data.Rows(0).Item("Maximo"))) Then
-        Return CLng(1)
+        Return 1
       Else
         ' The new id is one past the stored maximum, e.g. a Maximo of 41 gives 42. Insert then
         ' stores that number as the string "42".
