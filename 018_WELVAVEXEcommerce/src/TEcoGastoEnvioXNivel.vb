@@ -230,8 +230,7 @@ Public Class TEcoGastoEnvioXNivel
                         Rec.Zona_Id = Row("Zona_Id")
                         Rec.Zona_Nombre = Row("Zona_Descripcion")
 
-                        Dim rowTable = Rec
-                        Resultado.Add(rowTable)
+                        Resultado.Add(Rec)
                     Next
                     Return Resultado
                 Else
