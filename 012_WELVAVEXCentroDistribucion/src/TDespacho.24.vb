@@ -203,12 +203,12 @@ Partial Public Class TDespacho
         Try
             Dim rules As BasicHttpBinding
             Try
-                ' 3072 is the numeric value of SecurityProtocolType.Tls12. The flag is added only
+                ' The Tls12 flag is added only
                 ' when it is absent, so protocols already enabled stay on. A failure here is
                 ' ignored, and the connection then proceeds with whatever protocols are already
                 ' set.
                 If (Not System.Net.ServicePointManager.SecurityProtocol.ToString().Contains(System.Net.SecurityProtocolType.Tls12.ToString())) Then
-                    System.Net.ServicePointManager.SecurityProtocol += CType(3072, System.Net.SecurityProtocolType)
+                    System.Net.ServicePointManager.SecurityProtocol += System.Net.SecurityProtocolType.Tls12
                 End If
             Catch exProtocolo As Exception
             End Try
