@@ -23,7 +23,7 @@ Partial Public Class TPrefacProforma
                 ' Exceptions are caught and reported the same way, so callers must check the
                 ' result rather than rely on a throw.
                 If .Execute Then Return True
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return False
             End With
         Catch ex As System.Exception
@@ -46,7 +46,7 @@ Partial Public Class TPrefacProforma
                     .Where(New TField("Proforma_Id"), , New TValue(_Cols.Prefactura_Id))
                 End If
                 If .Execute Then Return True
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return False
             End With
         Catch ex As System.Exception
@@ -65,7 +65,7 @@ Partial Public Class TPrefacProforma
                 .Where(New TField("Suc_Id"), , New TValue(_Cols.Suc_Id))
                 .Where(New TField("Prefactura_Id"), , New TValue(_Cols.Prefactura_Id))
                 If .Execute Then Return True
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return False
             End With
         Catch ex As System.Exception
@@ -83,7 +83,7 @@ Partial Public Class TPrefacProforma
                 .Where(New TField("Suc_Id"), , New TValue(_Cols.Suc_Id))
                 .Where(New TField("Prefactura_Id"), , New TValue(_Cols.Prefactura_Id))
                 If .Execute Then Return True
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return False
             End With
         Catch ex As System.Exception
@@ -153,7 +153,7 @@ Partial Public Class TPrefacProforma
                     Return Nothing
                 End If
             Else
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return Nothing
             End If
         Catch ex As System.Exception
@@ -197,7 +197,7 @@ Partial Public Class TPrefacProforma
                 _Qry.Data.TableName = "Bonificaciones"
                 Return _Qry.Data
             Else
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return Nothing
             End If
         Catch ex As System.Exception
@@ -234,7 +234,7 @@ Partial Public Class TPrefacProforma
                 _Qry.Data.TableName = "Descuentos"
                 Return _Qry.Data
             Else
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return Nothing
             End If
         Catch ex As System.Exception
@@ -272,7 +272,7 @@ Partial Public Class TPrefacProforma
                 _Qry.Data.TableName = "Impuestos"
                 Return _Qry.Data
             Else
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return Nothing
             End If
         Catch ex As System.Exception
@@ -310,7 +310,7 @@ Partial Public Class TPrefacProforma
                 _Qry.Data.TableName = "Gasto"
                 Return _Qry.Data
             Else
-                _MsgError = DirectCast(_Qry, TSql).MSG_Error
+                _MsgError = _Qry.MSG_Error
                 Return Nothing
             End If
         Catch ex As System.Exception
