@@ -144,7 +144,7 @@ Public Class TEcoOrden
 
             If SelTmp.Open Then
                 If (SelTmp.RowCount > 0) Then
-                    For Each _Dot As DataRow In DirectCast(SelTmp, TSql).Data.Rows
+                    For Each _Dot As DataRow In SelTmp.Data.Rows
                         Dim regEcoOrden As New TRegEcoOrden
 
                         regEcoOrden.Estado = _Dot("Venta_Estado")
@@ -219,7 +219,7 @@ Public Class TEcoOrden
 
             If SelOrden.Open Then
                 If SelOrden.RowCount > 0 Then
-                    For Each _Dot As DataRow In DirectCast(SelOrden, TSql).Data.Rows
+                    For Each _Dot As DataRow In SelOrden.Data.Rows
                         Dim regOrden As New TRegEcoOrden
 
                         regOrden.Venta_Id = _Dot("Venta_Id")
@@ -266,7 +266,7 @@ Public Class TEcoOrden
                 .Where(New TField("Venta_id"), TOperador.Igual, New TValue(_Cols.Venta_Id))
                 .Where(New TField("Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
                 If Not .Execute Then
-                    Throw New Exception(DirectCast(UpdDetalle, TSql).MSG_Error)
+                    Throw New Exception(UpdDetalle.MSG_Error)
                 End If
             End With
 
@@ -286,7 +286,7 @@ Public Class TEcoOrden
                 .Where(New TField("Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
                 If Not .Execute Then
-                    Throw New Exception(DirectCast(UpdEmpSuc, TSql).MSG_Error)
+                    Throw New Exception(UpdEmpSuc.MSG_Error)
                 End If
             End With
 
@@ -382,7 +382,7 @@ Public Class TEcoOrden
 
                     Dim Lst As New List(Of TRegEcoArticulo)
 
-                    Lst = (From A In DirectCast(QEmpSuc, TSql).Data.Rows.Cast(Of Object)() Select New TRegEcoArticulo With {.Articulo_Id = A("Articulo_Id"), .Calificacion = A("AXS_Calificacion_Cantidad"), .Puntuacion = A("Total")}).ToList
+                    Lst = (From A In QEmpSuc.Data.Rows.Cast(Of Object)() Select New TRegEcoArticulo With {.Articulo_Id = A("Articulo_Id"), .Calificacion = A("AXS_Calificacion_Cantidad"), .Puntuacion = A("Total")}).ToList
 
                     Return Lst
                 Else
@@ -451,7 +451,7 @@ Public Class TEcoOrden
 
             If SelFinal.Open AndAlso SelFinal.RowCount > 0 Then
 
-                For Each _Dot As DataRow In DirectCast(SelFinal, TSql).Data.Rows
+                For Each _Dot As DataRow In SelFinal.Data.Rows
                     Dim regEcoOrden As New TRegEcoOrden
 
                     regEcoOrden.Articulo_Id = _Dot("Articulo_Id")
