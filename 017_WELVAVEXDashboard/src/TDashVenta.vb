@@ -30,7 +30,7 @@ Public Class TDashVenta
             ' Every failure path stores the text in _MsgError and returns False instead of
             ' throwing, so callers must check the result.
             Dim wComando As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "DSB_Venta"
             End With
             wComando.Into("Emp_Id", New WELVAVEX.AccesoDatos.TValue(Me._Cols.Emp_Id))
@@ -75,7 +75,7 @@ Public Class TDashVenta
             ' Only the table is set, with no filter, before Execute. Venta_Insert relies on this
             ' to clear the stored summaries before reloading them.
             Dim wComando As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "DSB_Venta"
             End With
             If wComando.Execute Then

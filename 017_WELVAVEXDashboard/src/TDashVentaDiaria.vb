@@ -29,7 +29,7 @@ Public Class TDashVentaDiaria
             ' Failures are reported through _MsgError and a False result, never by throwing, so
             ' the return value must be checked.
             Dim wComando As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "DSB_VentaDiaria"
             End With
             wComando.Into("Emp_Id", New WELVAVEX.AccesoDatos.TValue(Me._Cols.Emp_Id))
@@ -73,7 +73,7 @@ Public Class TDashVentaDiaria
             ' Only the table is set and no filter is added. VentaDiaria_Insert depends on this to
             ' clear the daily rows before reloading them.
             Dim wComando As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "DSB_VentaDiaria"
             End With
             If wComando.Execute Then

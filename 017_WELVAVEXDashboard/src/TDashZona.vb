@@ -38,7 +38,7 @@ Public Class TDashZona
     Public Overrides Function Insert() As Boolean
         Try
             Dim wComando As New WELVAVEX.AccesoDatos.TInsert(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "Zona"
             End With
             wComando.Into("Zona_Id", New WELVAVEX.AccesoDatos.TValue(Me._Cols.Zona_Id))
@@ -84,7 +84,7 @@ Public Class TDashZona
     Public Overrides Function Remove() As Boolean
         Try
             Dim wComando As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
-            With CType(wComando, WELVAVEX.AccesoDatos.TModify)
+            With wComando
                 .Table = "Zona"
             End With
             If wComando.Execute Then
