@@ -97,13 +97,13 @@ Partial Public Class TDashboardData
             End With
             ' This is today with the time of day removed. It is used only for the day bounds of
             ' the invoice and ticket queries.
-            Dim __Fecha = CDate(Now.ToShortDateString)
+            Dim Hoy = CDate(Now.ToShortDateString)
             ' These are gross invoice amounts, given the same aliases as the statistics sums so
             ' that they land in the same union columns.
-            Dim Exento__1 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Exento_Bruto"), "Exento")
-            Dim Gravado__1 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Gravado_Bruto"), "Gravado")
-            Dim Descuento__1 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Descuento"), "Descuento")
-            Dim Impuesto__1 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Impuesto"), "Impuesto")
+            Dim ExentoFactura As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Exento_Bruto"), "Exento")
+            Dim GravadoFactura As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Gravado_Bruto"), "Gravado")
+            Dim DescuentoFactura As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Descuento"), "Descuento")
+            Dim ImpuestoFactura As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Impuesto"), "Impuesto")
             With _QVentasTodo
                 .Selected(New AccesoDatos.TField("A", "Emp_Id"))
                 .Selected(New AccesoDatos.TField("", "Convert(Varchar,Datepart(yyyy,Factura_Fecha))  +  RIGHT(100 + Datepart(mm,Factura_Fecha),2)", "Periodo"))
@@ -118,10 +118,10 @@ Partial Public Class TDashboardData
                 .Selected(New AccesoDatos.TField("F", "Nivel2_Nombre"))
                 .Selected(New AccesoDatos.TField("G", "Nivel3_Nombre"))
 
-                .Selected(Exento__1)
-                .Selected(Gravado__1)
-                .Selected(Descuento__1)
-                .Selected(Impuesto__1)
+                .Selected(ExentoFactura)
+                .Selected(GravadoFactura)
+                .Selected(DescuentoFactura)
+                .Selected(ImpuestoFactura)
                 ' These are the same target column objects as in the statistics query. Reusing
                 ' them keeps the alias and the ISNULL default identical across the union.
                 .Selected(Meta_Monto)
@@ -164,15 +164,15 @@ Partial Public Class TDashboardData
                 ' Today's invoices fall in the half-open range from today at midnight up to, but
                 ' not including, tomorrow. This covers every time of day. The yyyyMMdd string is a
                 ' date literal that SQL Server reads the same way under any language setting.
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(__Fecha, "yyyyMMdd")))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(__Fecha.AddDays(1), "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
 
 
             End With
-            Dim Exento__2 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Exento_Bruto"), "Exento")
-            Dim Gravado__2 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Gravado_Bruto"), "Gravado")
-            Dim Descuento__2 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Descuento"), "Descuento")
-            Dim Impuesto__2 As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Impuesto"), "Impuesto")
+            Dim ExentoTicket As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Exento_Bruto"), "Exento")
+            Dim GravadoTicket As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Gravado_Bruto"), "Gravado")
+            Dim DescuentoTicket As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Descuento"), "Descuento")
+            Dim ImpuestoTicket As New WELVAVEX.AccesoDatos.TSum(New AccesoDatos.TField("A", "Factura_Impuesto"), "Impuesto")
 
             With _QTickets
                 .Selected(New AccesoDatos.TField("A", "Emp_Id"))
@@ -188,10 +188,10 @@ Partial Public Class TDashboardData
                 .Selected(New AccesoDatos.TField("F", "Nivel2_Nombre"))
                 .Selected(New AccesoDatos.TField("G", "Nivel3_Nombre"))
 
-                .Selected(Exento__2)
-                .Selected(Gravado__2)
-                .Selected(Descuento__2)
-                .Selected(Impuesto__2)
+                .Selected(ExentoTicket)
+                .Selected(GravadoTicket)
+                .Selected(DescuentoTicket)
+                .Selected(ImpuestoTicket)
                 .Selected(Meta_Monto)
                 .Selected(Meta_Dias_Habiles)
                 .Selected(Meta_Dias_Transcurrido)
@@ -226,8 +226,8 @@ Partial Public Class TDashboardData
                 .Where(New WELVAVEX.AccesoDatos.TField("H", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("H", "Periodo"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
 
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(__Fecha, "yyyyMMdd")))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(__Fecha.AddDays(1), "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
 
