@@ -13,29 +13,29 @@ namespace WELVAVEX.PlanLealtad
     {
         private bool Consultar_Tarjeta(ref string pMensaje)
         {
-            string text = "";
+            string result = "";
             // The encrypted input goes into exactly one request field, chosen by mode: pCupon for
             // a coupon, pCodigo_Canje for a redemption code, and pTarjeta otherwise. The other two
             // fields are sent empty.
-            string supervisorId = configuracion.EncriptarAES(this.txtTarjeta.Text, Valor_Llave_AES);
+            string tarjeta_encriptada = configuracion.EncriptarAES(this.txtTarjeta.Text, Valor_Llave_AES);
             try
             {
-                string text2 = "";
+                string data = "";
                 if (this._Es_Cupon)
                 {
                     // Coupon mode is the only one that sends the item list and asks the service
                     // not to return the 24-hour accumulated amount.
-                    text2 = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"" }) + "\",\"pCupon\":\"" + supervisorId + "\",\"pSolicita_Acumulado_24H\":\"false\",\"pArticulos\":\"" + this._Articulos + "\",\"pCodigo_Canje\":\"" + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
+                    data = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"" }) + "\",\"pCupon\":\"" + tarjeta_encriptada + "\",\"pSolicita_Acumulado_24H\":\"false\",\"pArticulos\":\"" + this._Articulos + "\",\"pCodigo_Canje\":\"" + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
                 }
                 else if (this._Es_Canje)
                 {
                     // Redemption mode sends empty card and coupon fields, so the service can
                     // identify the card only through the redemption code.
-                    text2 = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"", "\",\"pCupon\":\"" }) + "\",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\",\"pCodigo_Canje\":\"" + supervisorId + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
+                    data = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"", "\",\"pCupon\":\"" }) + "\",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\",\"pCodigo_Canje\":\"" + tarjeta_encriptada + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
                 }
                 else
                 {
-                    text2 = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"", supervisorId, "\",\"pCupon\":\"" }) + "\",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\",\"pCodigo_Canje\":\"" + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
+                    data = string.Concat(new object[] { "{\"pConexion\":\"", this._Token, "\",\"pEmp_Id\":\"", this._Emp_Id, "\",\"pTipo_Tarjeta\":\"", this._Tipo_Tarjeta, "\",\"pTarjeta\":\"", tarjeta_encriptada, "\",\"pCupon\":\"" }) + "\",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\",\"pCodigo_Canje\":\"" + "\",\"pUsuario_Id\":\"" + this._Usuario_Id + "\"}";
                 }
                 WebRequest webRequest = WebRequest.Create(this._Url_Lealtad_Tarjeta);
                 webRequest.Method = "POST";
@@ -44,7 +44,7 @@ namespace WELVAVEX.PlanLealtad
                 // called, because that call sends the request.
                 using (StreamWriter streamWriter = new StreamWriter(webRequest.GetRequestStream()))
                 {
-                    streamWriter.Write(text2);
+                    streamWriter.Write(data);
                     streamWriter.Flush();
                     streamWriter.Close();
                 }
@@ -58,11 +58,11 @@ namespace WELVAVEX.PlanLealtad
                         {
                             using (StreamReader streamReader = new StreamReader(responseStream))
                             {
-                                text = streamReader.ReadToEnd();
+                                result = streamReader.ReadToEnd();
                                 // The response is read dynamically. Any missing field, or a null
                                 // in a value-type field, makes its cast throw at run time, which
                                 // also ends in the catch.
-                                dynamic obj = JsonConvert.DeserializeObject(text);
+                                dynamic obj = JsonConvert.DeserializeObject(result);
                                 // A fresh model replaces the previous card's data before the
                                 // success check, so a rejection never leaves stale plan or balance
                                 // values behind.
@@ -97,21 +97,21 @@ namespace WELVAVEX.PlanLealtad
                                     // the card still receives an empty list rather than null.
                                     if (obj.Datos.Canje_Articulos != null)
                                     {
-                                        int num = 0;
-                                        // The condition runs num from 0 through Count - 1. With
+                                        int i = 0;
+                                        // The condition runs i from 0 through Count - 1. With
                                         // zero items it runs no iterations.
-                                        while (num <= obj.Datos.Canje_Articulos.Count - 1)
+                                        while (i <= obj.Datos.Canje_Articulos.Count - 1)
                                         {
                                             ArticuloCanjeModel item = new ArticuloCanjeModel
                                             {
-                                                Articulo_Id = (string)obj.Datos.Canje_Articulos[num].Articulo_Id,
-                                                Puntos = (decimal)obj.Datos.Canje_Articulos[num].Puntos,
-                                                Monto = (decimal)obj.Datos.Canje_Articulos[num].Monto,
-                                                Nombre = (string)obj.Datos.Canje_Articulos[num].Nombre,
-                                                Imagen = (string)obj.Datos.Canje_Articulos[num].Imagen
+                                                Articulo_Id = (string)obj.Datos.Canje_Articulos[i].Articulo_Id,
+                                                Puntos = (decimal)obj.Datos.Canje_Articulos[i].Puntos,
+                                                Monto = (decimal)obj.Datos.Canje_Articulos[i].Monto,
+                                                Nombre = (string)obj.Datos.Canje_Articulos[i].Nombre,
+                                                Imagen = (string)obj.Datos.Canje_Articulos[i].Imagen
                                             };
                                             list.Add(item);
-                                            num++;
+                                            i++;
                                         }
                                     }
                                     this._tarjeta.Canje_Articulos = list;
