@@ -19,16 +19,16 @@ Partial Public Class TExp_Orden_Encabezado_Par
             ' The status and branch filters below apply to the suborder alias B, not the header.
             ' An order with more than one matching suborder therefore comes back once for each of
             ' them.
-            Dim SubOrdenes As New WELVAVEX.AccesoDatos.TJoin(2, "Exp_Suborden_Encabezado_Par", "B", True)
+            Dim SubOrdenes As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Exp_Suborden_Encabezado_Par", "B", True)
             SubOrdenes.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
             SubOrdenes.Where(New TField("A", "CC_ID"), OperadoresFiltros.igual, New TField("B", "CC_ID"))
             SubOrdenes.Where(New TField("A", "Orden_Id"), OperadoresFiltros.igual, New TField("B", "Orden_Id"))
 
-            Dim Ubicacion As New WELVAVEX.AccesoDatos.TJoin(0, "EXP_Ubicacion", "U", True)
+            Dim Ubicacion As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Left, "EXP_Ubicacion", "U", True)
             Ubicacion.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("U", "Emp_Id"))
             Ubicacion.Where(New TField("A", "Ubicacion_Id"), OperadoresFiltros.igual, New TField("U", "Ubicacion_Id"))
 
-            Dim Estados As New WELVAVEX.AccesoDatos.TJoin(2, "Exp_Estatus", "ES", True)
+            Dim Estados As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Exp_Estatus", "ES", True)
             Estados.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("ES", "Emp_Id"))
             Estados.Where(New TField("A", "Estatus_id"), OperadoresFiltros.igual, New TField("ES", "Estatus_id"))
 
@@ -41,7 +41,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             Catch ex As Exception
                 Moneda_Local = 1
             End Try
-            Dim Moneda As New WELVAVEX.AccesoDatos.TJoin(2, "Moneda", "C", True)
+            Dim Moneda As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Moneda", "C", True)
             ' This join filters only on constants, so every row gets the same Codigo_Interfaz: the
             ' one for the company's local currency.
             Moneda.Where(New TField("C", "Moneda_Id"), OperadoresFiltros.igual, New TValue(Moneda_Local))
