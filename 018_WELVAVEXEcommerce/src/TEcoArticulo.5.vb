@@ -16,25 +16,25 @@ Partial Public Class TEcoArticulo
         Try
             Lst = New List(Of TRegEcoArticulo)
 
-            F = New TJoin(0, "Eco_Articulo_Imagenes", "B")
+            F = New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B")
 
             F.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             F.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            G = New TJoin(2, "Eco_Departamento", "DE")
+            G = New TJoin(TTipoJoin.Inner, "Eco_Departamento", "DE")
             G.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("DE", "Emp_Id"))
             G.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("DE", "Depto_Id"))
 
-            D = New TJoin(2, "Eco_Categoria_Articulo", "C")
+            D = New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "C")
             D.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             D.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim H = New TJoin(2, "Eco_SubCategoria_Articulo", "S")
+            Dim H = New TJoin(TTipoJoin.Inner, "Eco_SubCategoria_Articulo", "S")
             H.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             H.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("S", "Categoria_Id"))
             H.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
 
-            E = New TJoin(2, "Eco_Articulo_x_Sucursal", "D")
+            E = New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D")
             E.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             E.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
