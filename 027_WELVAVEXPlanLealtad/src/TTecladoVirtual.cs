@@ -31,17 +31,17 @@ namespace WELVAVEX.PlanLealtad
 		{
 			try
 			{
-				string environmentVariable = Environment.GetEnvironmentVariable("WINDIR");
-				string text = string.Empty;
+				string windir = Environment.GetEnvironmentVariable("WINDIR");
+				string rutaOsk = string.Empty;
 				long oldvalue = 0L;
-				if (text.Equals(string.Empty))
+				if (rutaOsk.Equals(string.Empty))
 				{
 					// A 32-bit process on 64-bit Windows sees system32 redirected; sysnative
 					// reaches the real system folder.
-					text = Path.Combine(Path.Combine(environmentVariable, "sysnative"), "osk.exe");
-					if (!File.Exists(text))
+					rutaOsk = Path.Combine(Path.Combine(windir, "sysnative"), "osk.exe");
+					if (!File.Exists(rutaOsk))
 					{
-						text = string.Empty;
+						rutaOsk = string.Empty;
 					}
 					else
 					{
@@ -54,31 +54,31 @@ namespace WELVAVEX.PlanLealtad
 								// redirected.
 								if (Wow64DisableWow64FsRedirection(ref oldvalue))
 								{
-									Process.Start(text);
+									Process.Start(rutaOsk);
 									Wow64EnableWow64FsRedirection(ref oldvalue);
 								}
 								else
 								{
-									Process.Start(text);
+									Process.Start(rutaOsk);
 								}
 							}
 							else
 							{
-								Process.Start(text);
+								Process.Start(rutaOsk);
 							}
 						}
 						catch (Exception)
 						{
-							text = string.Empty;
+							rutaOsk = string.Empty;
 						}
 					}
 				}
-				if (text.Equals(string.Empty))
+				if (rutaOsk.Equals(string.Empty))
 				{
-					text = Path.Combine(Path.Combine(environmentVariable, "system32"), "osk.exe");
-					if (!File.Exists(text))
+					rutaOsk = Path.Combine(Path.Combine(windir, "system32"), "osk.exe");
+					if (!File.Exists(rutaOsk))
 					{
-						text = string.Empty;
+						rutaOsk = string.Empty;
 					}
 					else
 					{
@@ -88,44 +88,44 @@ namespace WELVAVEX.PlanLealtad
 							{
 								if (Wow64DisableWow64FsRedirection(ref oldvalue))
 								{
-									Process.Start(text);
+									Process.Start(rutaOsk);
 									Wow64EnableWow64FsRedirection(ref oldvalue);
 								}
 								else
 								{
-									Process.Start(text);
+									Process.Start(rutaOsk);
 								}
 							}
 							else
 							{
-								Process.Start(text);
+								Process.Start(rutaOsk);
 							}
 						}
 						catch (Exception)
 						{
-							text = string.Empty;
+							rutaOsk = string.Empty;
 						}
 					}
 				}
-				if (text.Equals(string.Empty))
+				if (rutaOsk.Equals(string.Empty))
 				{
-					text = "osk.exe";
+					rutaOsk = "osk.exe";
 					// A failure here is not caught locally and falls to the outer handler.
 					if (Environment.Is64BitOperatingSystem)
 					{
 						if (Wow64DisableWow64FsRedirection(ref oldvalue))
 						{
-							Process.Start(text);
+							Process.Start(rutaOsk);
 							Wow64EnableWow64FsRedirection(ref oldvalue);
 						}
 						else
 						{
-							Process.Start(text);
+							Process.Start(rutaOsk);
 						}
 					}
 					else
 					{
-						Process.Start(text);
+						Process.Start(rutaOsk);
 					}
 				}
 			}
