@@ -21,7 +21,7 @@ namespace WELVAVEX.PlanLealtad
                 {
                     string respuesta = "";
 
-                    string WKC_Aes_01 = EncriptarAES(pTarjeta, Valor_Llave_AES);
+                    string tarjetaCifrada = EncriptarAES(pTarjeta, Valor_Llave_AES);
 
                     try
                     {
@@ -30,7 +30,7 @@ namespace WELVAVEX.PlanLealtad
                         if (pEsCanje)
                             request = "{\"pConexion\":\"" + pToken + "\",\"pEmp_Id\":\"" + pEmp_Id + "\",\"pTipo_Tarjeta\":\"" + pTipo_Tarjeta + "\",\"pTarjeta\":\"" + "\"" + ",\"pCupon\":\"" + "\"" + ",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\"" + ",\"pCodigo_Canje\":\"" + pTarjeta + "\",\"pUsuario_Id\":\"" + pUsuario_Id + "\"}";
                         else
-                            request = "{\"pConexion\":\"" + pToken + "\",\"pEmp_Id\":\"" + pEmp_Id + "\",\"pTipo_Tarjeta\":\"" + pTipo_Tarjeta + "\",\"pTarjeta\":\"" + WKC_Aes_01 + "\"" + ",\"pCupon\":\"" + "\"" + ",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\"" + ",\"pCodigo_Canje\":\"" + "\"" + ",\"pUsuario_Id\":\"" + pUsuario_Id + "\"}";
+                            request = "{\"pConexion\":\"" + pToken + "\",\"pEmp_Id\":\"" + pEmp_Id + "\",\"pTipo_Tarjeta\":\"" + pTipo_Tarjeta + "\",\"pTarjeta\":\"" + tarjetaCifrada + "\"" + ",\"pCupon\":\"" + "\"" + ",\"pSolicita_Acumulado_24H\":\"true\",\"pArticulos\":\"" + "\"" + ",\"pCodigo_Canje\":\"" + "\"" + ",\"pUsuario_Id\":\"" + pUsuario_Id + "\"}";
 
                         WebRequest httpRequest = WebRequest.Create(pUrl_Lealtad);
                         httpRequest.Method = "POST";
