@@ -258,17 +258,17 @@ namespace WELVAVEX.PlanLealtad
         {
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None;
             // establece forma de la pantalla
-            GraphicsPath oPath_1 = new GraphicsPath();
-            oPath_1.StartFigure();
-            oPath_1.AddArc(new Rectangle(0, 0, 15, 15), 180, 90);
-            oPath_1.AddLine(15, 0, this.Width - 15, 0);
-            oPath_1.AddArc(new Rectangle(this.Width - 15, 0, 15, 15), -90, 90);
-            oPath_1.AddLine(this.Width, 15, this.Width, this.Height - 15);
-            oPath_1.AddArc(new Rectangle(this.Width - 15, this.Height - 15, 15, 15), 0, 90);
-            oPath_1.AddLine(this.Width - 15, this.Height, 15, this.Height);
-            oPath_1.AddArc(new Rectangle(0, this.Height - 15, 15, 15), 90, 90);
-            oPath_1.CloseFigure();
-            this.Region = new Region(oPath_1);
+            GraphicsPath oPath = new GraphicsPath();
+            oPath.StartFigure();
+            oPath.AddArc(new Rectangle(0, 0, 15, 15), 180, 90);
+            oPath.AddLine(15, 0, this.Width - 15, 0);
+            oPath.AddArc(new Rectangle(this.Width - 15, 0, 15, 15), -90, 90);
+            oPath.AddLine(this.Width, 15, this.Width, this.Height - 15);
+            oPath.AddArc(new Rectangle(this.Width - 15, this.Height - 15, 15, 15), 0, 90);
+            oPath.AddLine(this.Width - 15, this.Height, 15, this.Height);
+            oPath.AddArc(new Rectangle(0, this.Height - 15, 15, 15), 90, 90);
+            oPath.CloseFigure();
+            this.Region = new Region(oPath);
             this.BackColor = configuracion.colores.ColorOtrasFormas;
         }
 
@@ -276,17 +276,17 @@ namespace WELVAVEX.PlanLealtad
         {   // pinta contorno de forma
             // Must trace the same path as the region in Load so the border sits on the clipped
             // edge.
-            GraphicsPath oPath_1 = new GraphicsPath();
-            oPath_1.StartFigure();
-            oPath_1.AddArc(new Rectangle(0, 0, 15, 15), 180, 90);
-            oPath_1.AddLine(15, 0, this.Width - 15, 0);
-            oPath_1.AddArc(new Rectangle(this.Width - 15, 0, 15, 15), -90, 90);
-            oPath_1.AddLine(this.Width, 15, this.Width, this.Height - 15);
-            oPath_1.AddArc(new Rectangle(this.Width - 15, this.Height - 15, 15, 15), 0, 90);
-            oPath_1.AddLine(this.Width - 15, this.Height, 15, this.Height);
-            oPath_1.AddArc(new Rectangle(0, this.Height - 15, 15, 15), 90, 90);
-            oPath_1.CloseFigure();
-            e.Graphics.DrawPath(new System.Drawing.Pen(configuracion.colores.ColorBordeOtrasFormas, 2), oPath_1);
+            GraphicsPath oPath = new GraphicsPath();
+            oPath.StartFigure();
+            oPath.AddArc(new Rectangle(0, 0, 15, 15), 180, 90);
+            oPath.AddLine(15, 0, this.Width - 15, 0);
+            oPath.AddArc(new Rectangle(this.Width - 15, 0, 15, 15), -90, 90);
+            oPath.AddLine(this.Width, 15, this.Width, this.Height - 15);
+            oPath.AddArc(new Rectangle(this.Width - 15, this.Height - 15, 15, 15), 0, 90);
+            oPath.AddLine(this.Width - 15, this.Height, 15, this.Height);
+            oPath.AddArc(new Rectangle(0, this.Height - 15, 15, 15), 90, 90);
+            oPath.CloseFigure();
+            e.Graphics.DrawPath(new System.Drawing.Pen(configuracion.colores.ColorBordeOtrasFormas, 2), oPath);
         }
 
         private void FrmTarjetaFisicaActivar_KeyDown(object sender, KeyEventArgs e)
