@@ -293,7 +293,7 @@ Public Class TCallCenter
 
                         ' Only section 1 rows get placeholder substitution; rows of any other
                         ' section are appended exactly as stored.
-                        If _Seccion = 1 Then
+                        If _Seccion = WELVAVEX.Comunicacion.TSeccion_Email.Encabezado Then
                             ' Etiquetas holds the tags as a pipe-separated list. Tags are
                             ' matched ignoring case, but Replace looks for the tag exactly as
                             ' listed, so the HTML must use that same spelling. Tags not in

@@ -753,7 +753,7 @@ Public Class TCotizacion
 
                         Select Case _Seccion
 
-                            Case 1
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Encabezado
                                 If lnEmail("Etiquetas") <> "" Then
                                     ' Ciclo Etiquetas
                                     'Grupo de etiquetas
@@ -824,7 +824,7 @@ Public Class TCotizacion
                                     Next
                                 End If
                                 linea = linea & emailWork & Chr(13)
-                            Case 2
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Detalle
                                 Dim LnDetalle As DataRow
                                 Dim line As String = emailWork
                                 Dim _Numero As Integer = 1
@@ -841,7 +841,7 @@ Public Class TCotizacion
                                     _Numero += 1
                                     linea = linea & line & Chr(13)
                                 Next
-                            Case 3
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Pie
                                 linea = linea & emailWork & Chr(13)
 
                         End Select
@@ -894,7 +894,7 @@ Public Class TCotizacion
 
                         Select Case _Seccion
 
-                            Case 1
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Encabezado
                                 If lnEmail("Etiquetas") <> "" Then
                                     ' Ciclo Etiquetas
                                     'Grupo de etiquetas
@@ -952,10 +952,10 @@ Public Class TCotizacion
                                 End If
 
                                 linea = linea & emailWork & Chr(13)
-                            Case 2
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Detalle
                                 Dim line As String = emailWork
                                 Select Case _Posicion
-                                    Case 1
+                                    Case WELVAVEX.Comunicacion.TPosicionEmail.Inst_Inicio
                                         line = line.Replace("[NUM_INS]", "1")
                                         line = line.Replace("[INSTRUCCION]", "INSTRUCCION NUMERO 1")
                                         linea = linea & line & Chr(13)
@@ -964,12 +964,12 @@ Public Class TCotizacion
                                         line = line.Replace("[NUM_INS]", "2")
                                         line = line.Replace("[INSTRUCCION]", "INSTRUCCION NUMERO 2")
                                         linea = linea & line & Chr(13)
-                                    Case 2
+                                    Case WELVAVEX.Comunicacion.TPosicionEmail.Inicio
                                         line = line.Replace("[LBL_CANTIDAD]", "Cantidad")
                                         line = line.Replace("[LBL_CODIGO]", "Codigo")
                                         line = line.Replace("[LBL_NOMBRE]", "Nombre")
                                         linea = linea & line & Chr(13)
-                                    Case 3
+                                    Case WELVAVEX.Comunicacion.TPosicionEmail.Detalle
                                         Dim LnDetalle As DataRow
                                         Dim _Numero As Integer = 1
                                         For Each LnDetalle In pTabla.Rows
@@ -982,7 +982,7 @@ Public Class TCotizacion
                                             linea = linea & line & Chr(13)
                                         Next
                                 End Select
-                            Case 3
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Pie
                                 linea = linea & emailWork & Chr(13)
 
                         End Select
@@ -1032,7 +1032,7 @@ Public Class TCotizacion
 
                         Select Case _Seccion
 
-                            Case 1
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Encabezado
                                 If lnEmail("Etiquetas") <> "" Then
                                     ' Ciclo Etiquetas
                                     'Grupo de etiquetas
@@ -1097,7 +1097,7 @@ Public Class TCotizacion
                                 End If
 
                                 linea = linea & emailWork & Chr(13)
-                            Case 2
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Detalle
                                 Dim LnDetalle As DataRow
                                 Dim line As String = ""
                                 For Each LnDetalle In pTabla.Rows
@@ -1115,7 +1115,7 @@ Public Class TCotizacion
                                     line = line.Replace("[CostoNeto]", Format(CDbl(LnDetalle("CostoNeto")), "###,##0.00"))
                                     linea = linea & line & Chr(13)
                                 Next
-                            Case 3
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Pie
                                 If lnEmail("Etiquetas").ToString.IndexOf("|") > 0 Then
                                     Dim ArrEtiquetas As String()
                                     Dim Etiquetas As String
