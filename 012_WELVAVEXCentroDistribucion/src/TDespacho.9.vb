@@ -168,7 +168,7 @@ Partial Public Class TDespacho
 
                         Select Case Seccion
 
-                            Case 1 'Encabezado
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Encabezado
 
                                 ' An empty tag list leaves the header HTML unchanged.
                                 If Fila.Item("Etiquetas") <> "" Then
@@ -221,7 +221,7 @@ Partial Public Class TDespacho
 
                                 _Texto = _Texto & Html_Seccion & vbCr
 
-                            Case 2 'Detalle
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Detalle
                                 Dim Html_Detalle As String = Html_Seccion
                                 Dim Num_Fila As Integer = 1
 
@@ -250,7 +250,7 @@ Partial Public Class TDespacho
 
                                 Next
 
-                            Case 3 'Pie de Factura
+                            Case WELVAVEX.Comunicacion.TSeccion_Email.Pie
 
                                 ' An empty tag list leaves this footer row as stored.
                                 If Fila.Item("Etiquetas").ToString <> "" Then

@@ -292,7 +292,7 @@ Partial Public Class TPrefacProforma
                         Dim xPosicion As Integer = CType(Fila.Item("Posicion"), Integer)
 
                         Select Case xSeccion
-                            Case 1 : 'Encabezado
+                            Case TSeccion_Email.Encabezado
 
                                 If Fila.Item("Etiquetas") <> "" Then
                                     ' Tags are matched in upper case, but Replace uses the tag
@@ -318,7 +318,7 @@ Partial Public Class TPrefacProforma
 
                                 result = result & result1 & vbCr
 
-                            Case 2 : 'Detalle
+                            Case TSeccion_Email.Detalle
                                 Dim xDtRow As DataRow
                                 Dim result2 As String = result1
                                 Dim xNLinea As Integer = 1
@@ -344,7 +344,7 @@ Partial Public Class TPrefacProforma
                                     result = result & result2 & vbCr
                                 Next
 
-                            Case 3 : 'Pies
+                            Case TSeccion_Email.Pie
                                 ' Footer tags are processed whenever Etiquetas is not
                                 ' empty, including a lone tag with no separator.
                                 If Fila.Item("Etiquetas").ToString <> "" Then
