@@ -196,39 +196,39 @@ namespace WELVAVEX.PlanLealtad
                                 using (StreamReader reader = new StreamReader(stream))
                                 {
                                     result = reader.ReadToEnd();
-                                    var lsbrequest = JsonConvert.DeserializeObject<dynamic>(result);
+                                    var consulta = JsonConvert.DeserializeObject<dynamic>(result);
 
-                                    if ((bool)lsbrequest.Exitoso)
+                                    if ((bool)consulta.Exitoso)
                                     {
                                         _socio = new SocioDetalleModel();
-                                        _socio.Socio_Id = lsbrequest.Datos.Socio_Id;
-                                        _socio.Socio_Nombre = lsbrequest.Datos.Socio_Nombre;
-                                        _socio.Tipo_Identificacion = lsbrequest.Datos.Tipo_Identificacion;
-                                        _socio.Identificacion_Id = lsbrequest.Datos.Identificacion_Id;
-                                        _socio.Socio_Correo = lsbrequest.Datos.Socio_Correo;
-                                        _socio.Socio_Telefono = lsbrequest.Datos.Socio_Telefono;
-                                        _socio.Socio_Telefono_Fijo = lsbrequest.Datos.Socio_Telefono_Fijo;
-                                        _socio.Socio_Fecha_Nacimiento = lsbrequest.Datos.Socio_Fecha_Nacimiento;
-                                        _socio.Socio_Filtro1 = lsbrequest.Datos.Socio_Filtro1;
-                                        _socio.Socio_Filtro2 = lsbrequest.Datos.Socio_Filtro2;
-                                        _socio.Socio_Filtro3 = lsbrequest.Datos.Socio_Filtro3;
-                                        _socio.Socio_Filtro4 = lsbrequest.Datos.Socio_Filtro4;
-                                        _socio.Socio_Filtro5 = lsbrequest.Datos.Socio_Filtro5;
-                                        _socio.Socio_Estado = lsbrequest.Datos.Socio_Estado;
+                                        _socio.Socio_Id = consulta.Datos.Socio_Id;
+                                        _socio.Socio_Nombre = consulta.Datos.Socio_Nombre;
+                                        _socio.Tipo_Identificacion = consulta.Datos.Tipo_Identificacion;
+                                        _socio.Identificacion_Id = consulta.Datos.Identificacion_Id;
+                                        _socio.Socio_Correo = consulta.Datos.Socio_Correo;
+                                        _socio.Socio_Telefono = consulta.Datos.Socio_Telefono;
+                                        _socio.Socio_Telefono_Fijo = consulta.Datos.Socio_Telefono_Fijo;
+                                        _socio.Socio_Fecha_Nacimiento = consulta.Datos.Socio_Fecha_Nacimiento;
+                                        _socio.Socio_Filtro1 = consulta.Datos.Socio_Filtro1;
+                                        _socio.Socio_Filtro2 = consulta.Datos.Socio_Filtro2;
+                                        _socio.Socio_Filtro3 = consulta.Datos.Socio_Filtro3;
+                                        _socio.Socio_Filtro4 = consulta.Datos.Socio_Filtro4;
+                                        _socio.Socio_Filtro5 = consulta.Datos.Socio_Filtro5;
+                                        _socio.Socio_Estado = consulta.Datos.Socio_Estado;
 
                                         _socio.Tarjetas = new List<TarjetaSocioModel>();
                                         int i = 0;
-                                        while (lsbrequest.Datos.Tarjetas.Count - 1 >= i)
+                                        while (consulta.Datos.Tarjetas.Count - 1 >= i)
                                         {
                                             TarjetaSocioModel tarjetaSocio = new TarjetaSocioModel
                                             {
-                                                Tarjeta_Tipo = lsbrequest.Datos.Tarjetas[i].Tarjeta_Tipo,
-                                                Tarjeta_Id = lsbrequest.Datos.Tarjetas[i].Tarjeta_Id,
-                                                Tarjeta_Principal = lsbrequest.Datos.Tarjetas[i].Tarjeta_Principal,
-                                                Tarjeta_Activa = lsbrequest.Datos.Tarjetas[i].Tarjeta_Activa,
-                                                Tarjeta_Disponible = lsbrequest.Datos.Tarjetas[i].Tarjeta_Disponible,
-                                                Tarjeta_Aplica_Validacion_Edad = lsbrequest.Datos.Tarjetas[i].Tarjeta_Aplica_Validacion_Edad,
-                                                Tarjeta_Edad_Minima_Permitida = lsbrequest.Datos.Tarjetas[i].Tarjeta_Edad_Minima_Permitida
+                                                Tarjeta_Tipo = consulta.Datos.Tarjetas[i].Tarjeta_Tipo,
+                                                Tarjeta_Id = consulta.Datos.Tarjetas[i].Tarjeta_Id,
+                                                Tarjeta_Principal = consulta.Datos.Tarjetas[i].Tarjeta_Principal,
+                                                Tarjeta_Activa = consulta.Datos.Tarjetas[i].Tarjeta_Activa,
+                                                Tarjeta_Disponible = consulta.Datos.Tarjetas[i].Tarjeta_Disponible,
+                                                Tarjeta_Aplica_Validacion_Edad = consulta.Datos.Tarjetas[i].Tarjeta_Aplica_Validacion_Edad,
+                                                Tarjeta_Edad_Minima_Permitida = consulta.Datos.Tarjetas[i].Tarjeta_Edad_Minima_Permitida
                                             };
                                             _socio.Tarjetas.Add(tarjetaSocio);
                                             i += 1;
@@ -239,7 +239,7 @@ namespace WELVAVEX.PlanLealtad
                                     else
                                     {
                                         if (_socio == null) _socio = new SocioDetalleModel();
-                                        _socio.Msg_Error = lsbrequest.mensaje;
+                                        _socio.Msg_Error = consulta.mensaje;
                                     }
                                 }
                             }
