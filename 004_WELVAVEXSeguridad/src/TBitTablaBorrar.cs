@@ -238,10 +238,10 @@ namespace WELVAVEX.Seguridad
         private TRegBitTablaBorrar Record_Col(DataRow pItem)
         {
             Cols = new TRegBitTablaBorrar();
-            Cols.Bit_Id = (long)pItem.Field<long>("Bit_Id");
-            Cols.Tabla_Nombre = (string)pItem.Field<string>("Tabla_Nombre");
-            Cols.Consecutivo = (long)pItem.Field<long>("Consecutivo");
-            Cols.Tabla_Fec_Borra = (DateTime)pItem.Field<DateTime>("Tabla_Fec_Borra");
+            Cols.Bit_Id = pItem.Field<long>("Bit_Id");
+            Cols.Tabla_Nombre = pItem.Field<string>("Tabla_Nombre");
+            Cols.Consecutivo = pItem.Field<long>("Consecutivo");
+            Cols.Tabla_Fec_Borra = pItem.Field<DateTime>("Tabla_Fec_Borra");
             return Cols;
         }
 
@@ -268,7 +268,7 @@ namespace WELVAVEX.Seguridad
                         _Data.Tables.Remove("Consecutivo");
                     }
                     _Data.Tables.Add(DtsIns.Data);
-                    Result = (int)DtsIns.Data.Rows[0].Field<int>(0);
+                    Result = DtsIns.Data.Rows[0].Field<int>(0);
                 }
                 else
                 {

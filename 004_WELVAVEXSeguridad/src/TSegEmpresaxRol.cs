@@ -231,9 +231,9 @@ namespace WELVAVEX.Seguridad
             Cols = new TRegSegEmpresaxRol();
             // Rol_Id is read as short while Emp_Id is read as int. These must match the column
             // types, or Field<T> throws.
-            Cols.Rol_Id = (short)pItem.Field<short>("Rol_Id");
-            Cols.Emp_Id = (int)pItem.Field<int>("Emp_Id");
-            Cols.ExR_Fec_Actualizacion = (DateTime)pItem.Field<DateTime>("ExR_Fec_Actualizacion");
+            Cols.Rol_Id = pItem.Field<short>("Rol_Id");
+            Cols.Emp_Id = pItem.Field<int>("Emp_Id");
+            Cols.ExR_Fec_Actualizacion = pItem.Field<DateTime>("ExR_Fec_Actualizacion");
             return Cols;
         }
     }
