@@ -96,8 +96,8 @@ Public Class TSegMenu
                 .SetValue("Menu_Fec_Actualizacion", New TValue(Now))
                 ' Both key parts are required. Without Modulo_Id, the same Menu_Id in other
                 ' modules would also be updated.
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
             End With
             If QUpdate.Execute() Then
                 Return True
@@ -124,8 +124,8 @@ Public Class TSegMenu
             Dim QDelete As New TDelete(_Transaccion.Conexion)
             With QDelete
                 .Table = "Seg_Menu"
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
             End With
             If QDelete.Execute() Then
                 Return True
@@ -150,11 +150,11 @@ Public Class TSegMenu
     Public Overrides Function ListKey() As Boolean
         Try
             Dim QJoin As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones", "B")
-            QJoin.Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-            QJoin.Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
+            QJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+            QJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
             ' This is an inner join, so a menu without an Opcion_Id 1 row returns nothing. That
             ' case is reported as "No hay datos" and _Cols is reset.
-            QJoin.Where(New TField("B", "Opcion_Id"), 0, New TValue(1))
+            QJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(1))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -175,8 +175,8 @@ Public Class TSegMenu
 
                 .From(New TFrom("Seg_Menu", "A", True))
                 .From(QJoin)
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("A", "Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -226,8 +226,8 @@ Public Class TSegMenu
                 .Selected(New TField("A", "Menu_Orden"))
 
                 .From(New TFrom("Seg_Menu", "A", True))
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("A", "Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)
@@ -264,8 +264,8 @@ Public Class TSegMenu
             QCase.AddWhen(New TValue(0), New TValue(0))
 
             Dim QJoinRolXMenuFavoritos As New TJoin(TTipoJoin.Left, "Seg_Menu_Favoritos", "C")
-            QJoinRolXMenuFavoritos.Where(New TField("C", "Modulo_Id"), 0, New TField("B", "Modulo_Id"))
-            QJoinRolXMenuFavoritos.Where(New TField("C", "Menu_Id"), 0, New TField("B", "Menu_Id"))
+            QJoinRolXMenuFavoritos.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+            QJoinRolXMenuFavoritos.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -280,10 +280,10 @@ Public Class TSegMenu
                 .From(New TFrom("Seg_Menu_x_Rol", "B", True))
                 .From(QJoinRolXMenuFavoritos)
 
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
-                .Where(New TField("B", "Rol_Id"), 0, New TValue(pRol_Id))
-                .Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-                .Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                .Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                .Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 .OrdenBy("A", "Menu_Padre")
                 .OrdenBy("A", "Menu_Orden")
@@ -333,9 +333,9 @@ Public Class TSegMenu
             QCase.AddWhen(New TValue(0), New TValue(0))
 
             Dim QJoinRolXMenu As New TJoin(TTipoJoin.Left, "Seg_Menu_x_Rol", pTablaPermiso)
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Rol_Id"), 0, New TValue(pRol_Id))
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), 0, New TField(pTablaMenu, "Modulo_Id"))
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), 0, New TField(pTablaMenu, "Menu_Id"))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Modulo_Id"))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -353,11 +353,11 @@ Public Class TSegMenu
 
                 .From(QJoinRolXMenu)
 
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
                 If pRol_Padre > 0 Then
-                    .Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-                    .Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
-                    .Where(New TField("B", "Rol_Id"), 0, New TValue(pRol_Padre))
+                    .Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                    .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                    .Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Padre))
                 End If
 
                 .OrdenBy("A", "Menu_Padre")
@@ -403,9 +403,9 @@ Public Class TSegMenu
             ' The join has no Opcion_Id condition, so a menu with several option grants for
             ' pRol_Id appears once per grant.
             Dim QJoinRolXMenu As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Rol", pTablaPermiso)
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Rol_Id"), 0, New TValue(pRol_Id))
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), 0, New TField(pTablaMenu, "Modulo_Id"))
-            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), 0, New TField(pTablaMenu, "Menu_Id"))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Modulo_Id"))
+            QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -419,12 +419,12 @@ Public Class TSegMenu
                 If pRol_Padre > 0 Then .From(New TFrom("Seg_Menu_x_Rol", "B", True))
                 .From(QJoinRolXMenu)
 
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
 
                 If pRol_Padre > 0 Then
-                    .Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-                    .Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
-                    .Where(New TField("B", "Rol_Id"), 0, New TValue(pRol_Padre))
+                    .Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                    .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                    .Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Padre))
                 End If
 
                 .OrdenBy("A", "Menu_Padre")
@@ -458,10 +458,10 @@ Public Class TSegMenu
             ' The user grant must match the role as well as the menu. A grant stored under another
             ' role does not count here.
             Dim QJoinRolXUsuarioXMenu As New TJoin(TTipoJoin.Left, "Seg_Menu_x_Usuario", "C")
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), 0, New TValue(pUsuario_Id))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Rol_Id"), 0, New TField("B", "Rol_Id"))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), 0, New TField("B", "Modulo_Id"))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), 0, New TField("B", "Menu_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -475,11 +475,11 @@ Public Class TSegMenu
                 .From(New TFrom("Seg_Menu_x_Rol", "B", True))
                 .From(QJoinRolXUsuarioXMenu)
 
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
-                .Where(New TField("B", "Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                .Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
 
-                .Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-                .Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
+                .Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 .OrdenBy("A", "Menu_Padre")
                 .OrdenBy("A", "Menu_Orden")
@@ -510,8 +510,8 @@ Public Class TSegMenu
             QCase.AddWhen(New TValue(0), New TValue(0))
 
             Dim QJoinRolXUsuarioXMenu As New TJoin(TTipoJoin.Left, "Seg_Usuario_x_Rol", "C")
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), 0, New TValue(pUsuario_Id))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Rol_Id"), 0, New TField("B", "Rol_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -532,10 +532,10 @@ Public Class TSegMenu
                 .From(New TFrom("Seg_Menu_x_Rol", "B", True))
                 .From(QJoinRolXUsuarioXMenu)
 
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
 
-                .Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-                .Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
+                .Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 .OrdenBy("A", "Menu_Padre")
                 .OrdenBy("A", "Menu_Orden")
@@ -564,17 +564,17 @@ Public Class TSegMenu
 
         Try
             Dim QJoinUsuario As New TJoin(TTipoJoin.Inner, "Seg_Usuario_x_Rol", "B")
-            QJoinUsuario.Where(New TField("A", "Usuario_Id"), 0, New TField("B", "Usuario_Id"))
+            QJoinUsuario.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
             Dim QJoinRol As New TJoin(TTipoJoin.Inner, "Seg_Rol", "C")
-            QJoinRol.Where(New TField("B", "Rol_Id"), 0, New TField("C", "Rol_Id"))
+            QJoinRol.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("C", "Rol_Id"))
 
             Dim QJoinPermiso As New TJoin(TTipoJoin.Inner, "Seg_Menu_x_Rol", "D")
-            QJoinPermiso.Where(New TField("B", "Rol_Id"), 0, New TField("D", "Rol_Id"))
+            QJoinPermiso.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("D", "Rol_Id"))
 
             Dim QJoinMenu As New TJoin(TTipoJoin.Inner, "Seg_Menu", "E")
-            QJoinMenu.Where(New TField("D", "Modulo_Id"), 0, New TField("E", "Modulo_Id"))
-            QJoinMenu.Where(New TField("D", "Menu_Id"), 0, New TField("E", "Menu_Id"))
+            QJoinMenu.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("E", "Modulo_Id"))
+            QJoinMenu.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("E", "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -587,8 +587,8 @@ Public Class TSegMenu
                 .From(QJoinRol)
                 .From(QJoinPermiso)
                 .From(QJoinMenu)
-                .Where(New TField("D", "Modulo_Id"), 0, New TValue(pModulo_Id))
-                .Where(New TField("D", "Menu_Id"), 0, New TConjunto(pMenu_Id))
+                .Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                .Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TConjunto(pMenu_Id))
 
                 If .Open Then
                     If .Data.Rows.Count > 0 Then
@@ -705,9 +705,9 @@ Public Class TSegMenu
         pTable = New DataTable
         Try
             Dim QJoinRolXUsuarioXMenu As New TJoin(TTipoJoin.Left, "Seg_Menu_x_Usuario", "C")
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), 0, New TValue(pUsuario_Id))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-            QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), 0, New TField("A", "Menu_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+            QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -718,9 +718,9 @@ Public Class TSegMenu
 
                 .From(New TFrom("Seg_Menu", "A", True))
                 .From(QJoinRolXUsuarioXMenu)
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModulo_Id))
-                .Where(New TField("A", "Menu_Nombre"), 6, New TConjunto(pMenu_Nombre))
-                .Where(New TField("C", "Usuario_Id"), 10)
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                .Where(New TField("A", "Menu_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pMenu_Nombre))
+                .Where(New TField("C", "Usuario_Id"), OperadoresFiltros.No_Es_Nulo)
                 .OrdenBy("A", "Menu_Orden")
 
                 If .Open Then
@@ -824,9 +824,9 @@ Public Class TSegMenu
                 With pUqPermiso
                     .Table = "Seg_Menu_Opciones"
                     .SetValue("Opcion_Validar", New TValue(nValor))
-                    .Where(New TField("Modulo_Id"), CInt(0), New TValue(drPermiso("Modulo_Id")))
-                    .Where(New TField("Menu_Id"), CInt(0), New TValue(drPermiso("Menu_Id")))
-                    .Where(New TField("Opcion_Id"), CInt(0), New TValue(drPermiso("Opcion_Id")))
+                    .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(drPermiso("Modulo_Id")))
+                    .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(drPermiso("Menu_Id")))
+                    .Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(drPermiso("Opcion_Id")))
 
                     If Not .Execute Then
                         _Transaccion.RollBack()
@@ -884,9 +884,9 @@ Public Class TSegMenu
     Public Function ListKey_x_Opcion(pOpcion_Id As Integer) As Boolean
         Try
             Dim QJoin As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones", "B")
-            QJoin.Where(New TField("B", "Modulo_Id"), 0, New TField("A", "Modulo_Id"))
-            QJoin.Where(New TField("B", "Menu_Id"), 0, New TField("A", "Menu_Id"))
-            QJoin.Where(New TField("B", "Opcion_Id"), 0, New TValue(pOpcion_Id))
+            QJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+            QJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+            QJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
 
             Dim QWho As New TQuery(_Transaccion.Conexion)
             With QWho
@@ -907,8 +907,8 @@ Public Class TSegMenu
 
                 .From(New TFrom("Seg_Menu", "A", True))
                 .From(QJoin)
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("A", "Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -973,7 +973,7 @@ Public Class TSegMenu
         With QMax
             .Selected(New TMax(New TField("A", "Menu_Id"), "Maximo"))
             .From(New TFrom("Seg_Menu", "A", True))
-            .Where(New TField("A", "Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
+            .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
             If .Open Then
                 If IsDBNull(.Data.Rows(0).Item("Maximo")) Then
                     Return 1
@@ -1004,7 +1004,7 @@ Public Class TSegMenu
             QMenu = New TQuery(_Transaccion.Conexion)
             QMenu.Selected(New TField("Menu_Id"))
             QMenu.From(New TFrom("Seg_Menu", True))
-            QMenu.Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
+            QMenu.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
             If QMenu.Open Then
                 If QMenu.RowCount > 0 Then
                     Insert = New TInsert(_Transaccion.Conexion)
@@ -1026,7 +1026,7 @@ Public Class TSegMenu
                                     Dim QClientesSA As New TQuery(_Transaccion.Conexion)
                                     QClientesSA.Selected(New TField("Usuario_Id"))
                                     QClientesSA.From(New TFrom("Seg_Usuario", True))
-                                    QClientesSA.Where(New TField("Rol_Id"), 0, New TValue(1))
+                                    QClientesSA.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(1))
                                     If QClientesSA.Open Then
                                         If QClientesSA.RowCount > 0 Then
                                             For Each RowCliSA As DataRow In QClientesSA.Data.Rows
@@ -1077,7 +1077,7 @@ Public Class TSegMenu
             QMenu.Selected(New TField("Menu_Id"))
             QMenu.Selected(New TField("Opcion_Id"))
             QMenu.From(New TFrom("Seg_Menu_Opciones", True))
-            QMenu.Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
+            QMenu.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
             If QMenu.Open Then
                 If QMenu.RowCount > 0 Then
                     Insert = New TInsert(_Transaccion.Conexion)
@@ -1095,7 +1095,7 @@ Public Class TSegMenu
                                     Dim QClientesSA As New TQuery(_Transaccion.Conexion)
                                     QClientesSA.Selected(New TField("Usuario_Id"))
                                     QClientesSA.From(New TFrom("Seg_Usuario", True))
-                                    QClientesSA.Where(New TField("Rol_Id"), 0, New TValue(1))
+                                    QClientesSA.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(1))
                                     If QClientesSA.Open Then
                                         If QClientesSA.RowCount > 0 Then
                                             For Each RowCliSA As DataRow In QClientesSA.Data.Rows
@@ -1144,8 +1144,8 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Menu_Id"))
                 .From(New TFrom("Seg_Menu", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(_Cols.Menu_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
 
                 If .Open Then
                     Return (.RowCount > 0)
@@ -1166,9 +1166,9 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Menu_Id"))
                 .From(New TFrom("Seg_Menu_Opciones", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-                .Where(New TField("Opcion_Id"), 0, New TValue(pOpcion_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                .Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
                 If .Open Then
                     Return (.RowCount > 0)
                 Else
@@ -1188,9 +1188,9 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Menu_Id"))
                 .From(New TFrom("Seg_Menu_x_Rol", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-                .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 If .Open Then
                     Return (.RowCount > 0)
                 Else
@@ -1214,10 +1214,10 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Menu_Id"))
                 .From(New TFrom("Seg_Menu_x_Usuario", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-                .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
-                .Where(New TField("Usuario_Id"), 0, New TValue(pUsuario_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
                 If .Open Then
                     Return (.RowCount > 0)
                 Else
@@ -1237,10 +1237,10 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Opcion_Id"))
                 .From(New TFrom("Seg_Menu_Opciones_x_Rol", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-                .Where(New TField("Opcion_Id"), 0, New TValue(pOpcion_Id))
-                .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                .Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
+                .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 If .Open Then
                     Return (.RowCount > 0)
                 Else
@@ -1263,10 +1263,10 @@ Public Class TSegMenu
             With QMenu
                 .Selected(New TField("Opcion_Id"))
                 .From(New TFrom("Seg_Menu_Opciones_x_Usuario", True))
-                .Where(New TField("Modulo_Id"), 0, New TValue(_Cols.Modulo_Id))
-                .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-                .Where(New TField("Opcion_Id"), 0, New TValue(pOpcion_Id))
-                .Where(New TField("Usuario_Id"), 0, New TValue(pUsuario_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                .Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
+                .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
                 If .Open Then
                     Return (.RowCount > 0)
                 Else
@@ -1288,8 +1288,8 @@ Public Class TSegMenu
             Dim QDelete As New TDelete(_Transaccion.Conexion)
             With QDelete
                 .Table = "Seg_Menu_x_Usuario"
-                .Where(New TField("Modulo_Id"), 0, New TValue(pDatos.Rows(0)("Modulo_Id")))
-                .Where(New TField("Usuario_Id"), 0, New TValue(pDatos.Rows(0)("Usuario_Id")))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pDatos.Rows(0)("Modulo_Id")))
+                .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pDatos.Rows(0)("Usuario_Id")))
                 If .Execute Then
                     Return True
                 Else
@@ -1353,8 +1353,8 @@ Public Class TSegMenu
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Usuario_Id"))
                 .From(New TFrom("Seg_Menu_x_Usuario", "A", True))
-                .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModuloId))
-                .Where(New TField("A", "Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                .Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -1373,10 +1373,10 @@ Public Class TSegMenu
                                 Dim QDelete As New TDelete(_Transaccion.Conexion)
                                 With QDelete
                                     .Table = "Seg_Menu_x_Usuario"
-                                    .Where(New TField("Modulo_Id"), 0, New TValue(pModuloId))
-                                    .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
-                                    .Where(New TField("Menu_Id"), 0, New TValue(pRowOri("Menu_Id")))
-                                    .Where(New TField("Usuario_Id"), 0, New TValue(pRowOri("Usuario_Id")))
+                                    .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                                    .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                                    .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pRowOri("Menu_Id")))
+                                    .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pRowOri("Usuario_Id")))
                                     If Not .Execute Then
                                         Return False
                                     End If
@@ -1421,8 +1421,8 @@ Public Class TSegMenu
                 With QWho
                     .Selected(New TField("A", "Menu_Id"))
                     .From(New TFrom("Seg_Menu_x_Rol", "A", True))
-                    .Where(New TField("A", "Modulo_Id"), 0, New TValue(pModuloId))
-                    .Where(New TField("A", "Rol_Id"), 0, New TValue(pRol_Id))
+                    .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                    .Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
 
                     If .Open Then
                         If .RowCount > 0 Then
@@ -1438,9 +1438,9 @@ Public Class TSegMenu
                                     Dim QDelete As New TDelete(_Transaccion.Conexion)
                                     With QDelete
                                         .Table = "Seg_Menu_x_Rol"
-                                        .Where(New TField("Modulo_Id"), 0, New TValue(pModuloId))
-                                        .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
-                                        .Where(New TField("Menu_Id"), 0, New TValue(pRowOri("Menu_Id")))
+                                        .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                                        .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                                        .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pRowOri("Menu_Id")))
                                         If Not .Execute Then
                                             Save_Msg(Me, QDelete.MSG_Error, "Borrar_Menu_x_Rol")
                                             Return False
@@ -1481,7 +1481,7 @@ Public Class TSegMenu
         With QRoles
             .Selected(New TField("A", "Rol_Id"))
             .From(New TFrom("Seg_Rol", "A", True))
-            .Where(New TField("A", "Rol_Padre"), 0, New TValue(pRol_Padre))
+            .Where(New TField("A", "Rol_Padre"), OperadoresFiltros.Igual, New TValue(pRol_Padre))
             If .Open Then
                 If .RowCount > 0 Then
                     For Each pRow In .Data.Rows
@@ -1534,9 +1534,9 @@ Public Class TSegMenu
         With QMenu
             .Selected(New TField("Menu_Id"))
             .From(New TFrom("Seg_Menu_x_Rol", True))
-            .Where(New TField("Modulo_Id"), 0, New TValue(pModulo_Id))
-            .Where(New TField("Menu_Id"), 0, New TValue(pMenu_Id))
-            .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+            .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+            .Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+            .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
             Return .Open AndAlso .RowCount > 0
         End With
     End Function
@@ -1573,8 +1573,8 @@ Public Class TSegMenu
             Dim QDelete As New TDelete(_Transaccion.Conexion)
             With QDelete
                 .Table = "Seg_Menu_x_Rol"
-                .Where(New TField("Modulo_Id"), 0, New TValue(pModuloId))
-                .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -1594,8 +1594,8 @@ Public Class TSegMenu
             Dim QDelete As New TDelete(_Transaccion.Conexion)
             With QDelete
                 .Table = "Seg_Menu_x_Usuario"
-                .Where(New TField("Modulo_Id"), 0, New TValue(pModuloId))
-                .Where(New TField("Rol_Id"), 0, New TValue(pRol_Id))
+                .Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                .Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
