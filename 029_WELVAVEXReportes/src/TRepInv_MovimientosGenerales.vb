@@ -57,67 +57,67 @@ Public Class TRepInv_MovimientosGenerales
             .From(New TFrom("Mov_Inventario_Detalle", "D", True))
             .From(New TFrom("Mov_Inventario_Encabezado", "E", True))
 
-            .Where(New TField("EM", "Emp_Id"), 0, New TValue(_Param.Empresa))
+            .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             ' A Sucursal of 0 means the filter falls back to the Sucursales list.
             If _Param.Sucursal <> 0 Then
-                .Where(New TField("S", "Suc_Id"), 0, New TValue(_Param.Sucursal))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
             Else
-                .Where(New TField("S", "Suc_Id"), 7, New TConjunto(_Param.Sucursales))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             End If
 
-            .Where(New TField("S", "Emp_ID"), 0, New TField("EM", "Emp_ID"))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
 
             ' The Bodegas list is used when it is set, otherwise the single Bodega.
-            .Where(New TField("B", "Bodega_Id"), 7, New TConjunto(CStr(IIf(_Param.Bodegas IsNot Nothing, _Param.Bodegas, _Param.Bodega))))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(CStr(IIf(_Param.Bodegas IsNot Nothing, _Param.Bodegas, _Param.Bodega))))
 
-            .Where(New TField("T", "Tipo_ID"), 7, New TConjunto(_Param.TiposMovimientos))
+            .Where(New TField("T", "Tipo_ID"), OperadoresFiltros.En, New TConjunto(_Param.TiposMovimientos))
 
-            .Where(New TField("B", "Emp_ID"), 0, New TField("S", "Emp_ID"))
-            .Where(New TField("B", "Suc_ID"), 0, New TField("S", "Suc_ID"))
+            .Where(New TField("B", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("B", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
 
             ' The filtered date column depends on the status. Any other Estado adds no date
             ' filter here, and for RE the outer query does not use this query.
             If (_Param.Estado.ToUpper = "GU") Then
                 'filtro por fecha de entrega del movimiento
-                .Where(New TField("E", "Mov_Fecha"), 4, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The bound is set one day past Fecha_Fin, so that movements stamped with a
                 ' time on the last day can still fall in range.
-                .Where(New TField("E", "Mov_Fecha"), 3, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
             ElseIf (_Param.Estado.ToUpper = "AP") Then
-                .Where(New TField("E", "Mov_Fecha_Aplicado"), 4, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Aplicado"), 3, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
             ElseIf (_Param.Estado.ToUpper = "AN") Then
-                .Where(New TField("E", "Mov_Fecha_Anulado"), 4, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Anulado"), 3, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
             End If
 
 
             ' When all articles are requested, no article filter is added.
-            If _Param.TodosArticulos = False Then .Where(New TField("D", "Articulo_ID"), 7, New TConjunto(_Param.Articulos))
+            If _Param.TodosArticulos = False Then .Where(New TField("D", "Articulo_ID"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
-            .Where(New TField("E", "Emp_Id"), 0, New TField("B", "Emp_Id"))
-            .Where(New TField("E", "Suc_Id"), 0, New TField("B", "Suc_Id"))
-            .Where(New TField("E", "Bodega_Id"), 0, New TField("B", "Bodega_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("E", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
             If _Param.Estado.ToUpper = "AP" Then
                 ' Under AP, movements already received (RE) still count as applied at their
                 ' origin warehouse, so both statuses are kept.
-                .Where(New TField("E", "Mov_Estado"), 7, New TConjunto("'AP','RE'"))
+                .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.En, New TConjunto("'AP','RE'"))
             Else
-                .Where(New TField("E", "Mov_Estado"), 0, New TValue(_Param.Estado))
+                .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
             End If
 
-            .Where(New TField("D", "Emp_Id"), 0, New TField("E", "Emp_Id"))
-            .Where(New TField("D", "Suc_Id"), 0, New TField("E", "Suc_Id"))
-            .Where(New TField("D", "Bodega_Id"), 0, New TField("E", "Bodega_Id"))
-            .Where(New TField("D", "Mov_Id"), 0, New TField("E", "Mov_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+            .Where(New TField("D", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Bodega_Id"))
+            .Where(New TField("D", "Mov_Id"), OperadoresFiltros.Igual, New TField("E", "Mov_Id"))
 
-            .Where(New TField("T", "Emp_ID"), 0, New TField("E", "Emp_ID"))
-            .Where(New TField("T", "Tipo_ID"), 0, New TField("E", "Tipo_ID"))
+            .Where(New TField("T", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("T", "Tipo_ID"), OperadoresFiltros.Igual, New TField("E", "Tipo_ID"))
 
-            .Where(New TField("A", "Emp_id"), 0, New TField("D", "Emp_Id"))
-            .Where(New TField("A", "Articulo_ID"), 0, New TField("D", "Articulo_ID"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TField("D", "Articulo_ID"))
 
 
         End With
@@ -155,50 +155,50 @@ Public Class TRepInv_MovimientosGenerales
             .From(New TFrom("Mov_Inventario_Detalle", "D", True))
             .From(New TFrom("Mov_Inventario_Encabezado", "E", True))
 
-            .Where(New TField("EM", "Emp_Id"), 0, New TValue(_Param.Empresa))
+            .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             If _Param.Sucursal <> 0 Then
-                .Where(New TField("S", "Suc_Id"), 0, New TValue(_Param.Sucursal))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
             Else
-                .Where(New TField("S", "Suc_Id"), 7, New TConjunto(_Param.Sucursales))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             End If
 
-            .Where(New TField("S", "Emp_ID"), 0, New TField("EM", "Emp_ID"))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
 
-            .Where(New TField("B", "Bodega_Id"), 7, New TConjunto(CStr(IIf(_Param.Bodegas IsNot Nothing, _Param.Bodegas, _Param.Bodega))))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(CStr(IIf(_Param.Bodegas IsNot Nothing, _Param.Bodegas, _Param.Bodega))))
 
-            .Where(New TField("T", "Tipo_ID"), 7, New TConjunto(_Param.TiposMovimientos))
+            .Where(New TField("T", "Tipo_ID"), OperadoresFiltros.En, New TConjunto(_Param.TiposMovimientos))
 
-            .Where(New TField("B", "Emp_ID"), 0, New TField("S", "Emp_ID"))
-            .Where(New TField("B", "Suc_ID"), 0, New TField("S", "Suc_ID"))
+            .Where(New TField("B", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("B", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
 
 
-            .Where(New TField("E", "Mov_Fecha_Recibido"), 4, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("E", "Mov_Fecha_Recibido"), 3, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
 
-            If _Param.TodosArticulos = False Then .Where(New TField("D", "Articulo_ID"), 7, New TConjunto(_Param.Articulos))
+            If _Param.TodosArticulos = False Then .Where(New TField("D", "Articulo_ID"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
-            .Where(New TField("E", "Emp_Id"), 0, New TField("B", "Emp_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             ' Received transfers are matched on their destination branch and warehouse, so
             ' they are listed under the receiving warehouse.
-            .Where(New TField("E", "Suc_Destino"), 0, New TField("B", "Suc_Id"))
-            .Where(New TField("E", "Bodega_Destino"), 0, New TField("B", "Bodega_Id"))
+            .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
             ' Only received movements enter this query, whatever Estado was requested.
-            .Where(New TField("E", "Mov_Estado"), 0, New TValue("RE"))
+            .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue("RE"))
 
             ' The detail rows are still joined on the header's own origin keys, because detail
             ' lines are stored under the movement's origin.
-            .Where(New TField("D", "Emp_Id"), 0, New TField("E", "Emp_Id"))
-            .Where(New TField("D", "Suc_Id"), 0, New TField("E", "Suc_Id"))
-            .Where(New TField("D", "Bodega_Id"), 0, New TField("E", "Bodega_Id"))
-            .Where(New TField("D", "Mov_Id"), 0, New TField("E", "Mov_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+            .Where(New TField("D", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Bodega_Id"))
+            .Where(New TField("D", "Mov_Id"), OperadoresFiltros.Igual, New TField("E", "Mov_Id"))
 
-            .Where(New TField("T", "Emp_ID"), 0, New TField("E", "Emp_ID"))
-            .Where(New TField("T", "Tipo_ID"), 0, New TField("E", "Tipo_ID"))
+            .Where(New TField("T", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("T", "Tipo_ID"), OperadoresFiltros.Igual, New TField("E", "Tipo_ID"))
 
-            .Where(New TField("A", "Emp_id"), 0, New TField("D", "Emp_Id"))
-            .Where(New TField("A", "Articulo_ID"), 0, New TField("D", "Articulo_ID"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TField("D", "Articulo_ID"))
 
 
         End With
