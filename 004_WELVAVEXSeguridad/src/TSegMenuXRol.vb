@@ -42,7 +42,7 @@ Public Class TSegMenuXRol : Inherits TManagerTable
 
 
             Org.Into("MxR_Fec_Actualizacion", New TValue(Now))
-            If CType(Org, TModify).Execute() Then
+            If Org.Execute() Then
                 Insert = True
             Else
                 Call Save_Msg(Me, Org.MSG_Error, "Insert")

@@ -42,7 +42,7 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
             Org.Into("Usuario_Id",  New TValue(_Cols.Usuario_Id) )
 
             Org.Into("MxU_Fec_Actualizacion", New TValue(Now))
-            If CType(Org, TModify).Execute() Then
+            If Org.Execute() Then
                 Insert = True
             Else
                 Call Save_Msg(Me, Org.MSG_Error, "Insert")

@@ -19,7 +19,7 @@ Namespace WELVAVEX.Seguridad
                 If _Exis = False Then
                     _Cols.Usuario_Id = GetNext_Identity()
                     Dim qUsuario As New TInsert(_Transaccion.Conexion)
-                    CType(qUsuario, TModify).Table = "Seg_Usuario"
+                    qUsuario.Table = "Seg_Usuario"
                     qUsuario.Into("Usuario_Id", New TValue(_Cols.Usuario_Id))
                     qUsuario.Into("Rol_Id", New TValue(Col.Rol_Id))
                     qUsuario.Into("Usuario_Nombre", New TValue(_Cols.Nombre))
@@ -38,10 +38,10 @@ Namespace WELVAVEX.Seguridad
                     qUsuario.Into("Usuario_Password_AES", New TValue(1))
                     qUsuario.Into("Usuario_Fec_Creacion", New TValue(Now))
                     qUsuario.Into("Usuario_Id_Crea", New TValue(_Cols.Usuario_Id_Crea))
-                    If CType(qUsuario, TModify).Execute() Then
+                    If qUsuario.Execute() Then
                         Return True
                     Else
-                        _MsgError = CType(qUsuario, TSql).MSG_Error
+                        _MsgError = qUsuario.MSG_Error
                         Return False
                     End If
                 Else
@@ -229,8 +229,8 @@ Namespace WELVAVEX.Seguridad
                 Dim Cmd As New TQuery(_Transaccion.Conexion)
                 Cmd.Selected(New TField("A", "Rol_Id", "Rol_Id"))
                 Cmd.Selected(New TField("A", "Usuario_Id", "Usuario_Id"))
-                CType(Cmd, TStandarQuery).From(New TFrom("Seg_Usuario_X_Rol", "A", True))
-                CType(Cmd, TStandarQuery).Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Usuario_Id))
+                Cmd.From(New TFrom("Seg_Usuario_X_Rol", "A", True))
+                Cmd.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Usuario_Id))
                 If Cmd.Open Then
                     For Each R As Data.DataRow In Cmd.Data.Rows
                         Dim reg As New TRegSegUsuarioXRol
@@ -258,8 +258,8 @@ Namespace WELVAVEX.Seguridad
                 Dim Cmd As New TQuery(_Transaccion.Conexion)
                 Cmd.Selected(New TField("A", "Rol_Id", "Rol_Id"))
                 Cmd.Selected(New TField("A", "Usuario_Id", "Usuario_Id"))
-                CType(Cmd, TStandarQuery).From(New TFrom("seg_usuario_X_Rol", "A", True))
-                CType(Cmd, TStandarQuery).Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(Rol_Id))
+                Cmd.From(New TFrom("seg_usuario_X_Rol", "A", True))
+                Cmd.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(Rol_Id))
                 If Cmd.Open Then
                     For Each R As Data.DataRow In Cmd.Data.Rows
                         Dim reg As New TRegSegUsuarioXRol
@@ -296,14 +296,14 @@ Namespace WELVAVEX.Seguridad
 
         Public Function Insertar_Usuario_X_Rol() As Boolean
             Dim qRoles As New TInsert(_Transaccion.Conexion)
-            CType(qRoles, TModify).Table = "seg_usuario_X_Rol"
+            qRoles.Table = "seg_usuario_X_Rol"
             qRoles.Into("Rol_Id", New TValue(_Cols.Rol_Id))
             qRoles.Into("Usuario_Id", New TValue(_Cols.Usuario_Id))
             qRoles.Into("Fec_Actualizacion", New TValue(_Cols.Fec_Actualizacion))
-            If CType(qRoles, TModify).Execute() Then
+            If qRoles.Execute() Then
                 Return True
             Else
-                _MsgError = CType(qRoles, TSql).MSG_Error
+                _MsgError = qRoles.MSG_Error
                 Return False
             End If
         End Function
