@@ -329,8 +329,7 @@ Partial Public Class TSegUsuario
     Public Function Eliminar_Usuario_Huellas(ByVal pUsuario_Id As Integer) As Boolean
 
         Try
-            Dim obj As New TUpdate(Me._Transaccion.Conexion)
-            Dim objst As TUpdate : objst = CType(obj, TUpdate)
+            Dim objst As New TUpdate(Me._Transaccion.Conexion)
 
             objst.Table = "Seg_Usuario"
             objst.SetValue("Usuario_Huella1", New TValue(""))
