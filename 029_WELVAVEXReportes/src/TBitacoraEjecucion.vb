@@ -88,7 +88,7 @@ Public Class TBitacoraEjecucion
                 .Top = 2
                 .Selected(New TField("A", "Report_ID"))
                 .From(New TFrom("Bitacora_Ejecucion_Reporte", "A"))
-                .Where(New TField("A", "Fec_Consulta"), Operadores.Igual, New TValue(Param.Fecha_Inicio))
+                .Where(New TField("A", "Fec_Consulta"), OperadoresFiltros.Igual, New TValue(Param.Fecha_Inicio))
 
                 If Qry.Open Then
                     _Eof = (Qry.RowCount <= 0)
@@ -145,9 +145,9 @@ Public Class TBitacoraEjecucion
                 .From(New TFrom("Bitacora_Ejecucion_Reporte", "A"))
                 ' All three keys must match. The same Documento_Id under another Documento_Tipo is
                 ' checked separately.
-                .Where(New TField("A", "Report_ID"), Operadores.Igual, New TValue(_Cols.Report_ID))
-                .Where(New TField("A", "Documento_Id"), Operadores.Igual, New TValue(_Cols.Documento_Id))
-                .Where(New TField("A", "Documento_Tipo"), Operadores.Igual, New TValue(_Cols.Documento_Tipo))
+                .Where(New TField("A", "Report_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Report_ID))
+                .Where(New TField("A", "Documento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Documento_Id))
+                .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Documento_Tipo))
 
                 If Qry.Open Then
                     'Se verifica si trajo un registro

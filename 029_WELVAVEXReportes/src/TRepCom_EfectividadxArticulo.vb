@@ -46,30 +46,30 @@ Public Class TRepCom_EfectividadxArticulo
             .From(New TFrom("Orden_Local_Detalle", "OD", True))
 
             ' Only orders in state AP are counted.
-            .Where(New TField("OE", "Orden_Estado"), Operador_Logico.Igual, New TValue("AP"))
-            .Where(New TField("OE", "Emp_Id"), Operador_Logico.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("OE", "Suc_Id"), Operador_Conjunto.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("OE", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
+            .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
             ' Both date bounds are inclusive and are compared as DD_MM_YYYY strings, so
             ' Fecha_Inicio and Fecha_Fin must use that format.
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("OE", "Emp_Id"), Operador_Logico.Igual, New TField("S", "Emp_Id"))
-            .Where(New TField("OE", "Suc_Id"), Operador_Logico.Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-            .Where(New TField("OE", "Emp_Id"), Operador_Logico.Igual, New TField("P", "Emp_Id"))
+            .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             ' The supplier comes from the order header. These inner joins drop orders whose
             ' branch, supplier or article has no matching row.
-            .Where(New TField("OE", "Prov_Id"), Operador_Logico.Igual, New TField("P", "Prov_Id"))
+            .Where(New TField("OE", "Prov_Id"), OperadoresFiltros.Igual, New TField("P", "Prov_Id"))
 
-            .Where(New TField("OD", "Emp_Id"), Operador_Logico.Igual, New TField("OE", "Emp_Id"))
-            .Where(New TField("OD", "Suc_Id"), Operador_Logico.Igual, New TField("OE", "Suc_Id"))
+            .Where(New TField("OD", "Emp_Id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
+            .Where(New TField("OD", "Suc_Id"), OperadoresFiltros.Igual, New TField("OE", "Suc_Id"))
             ' Detail lines match on company, branch and order id together. Lines from an order
             ' with the same id at another branch are not mixed in.
-            .Where(New TField("OD", "Orden_Id"), Operador_Logico.Igual, New TField("OE", "Orden_Id"))
+            .Where(New TField("OD", "Orden_Id"), OperadoresFiltros.Igual, New TField("OE", "Orden_Id"))
 
-            .Where(New TField("A", "Emp_Id"), Operador_Logico.Igual, New TField("OD", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), Operador_Logico.Igual, New TField("OD", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("OD", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("OD", "Articulo_Id"))
 
             ' Rows come sorted by supplier name, then by branch name.
             .OrdenBy("P", "Prov_Nombre", TipoOrden.Ascendente)

@@ -22,7 +22,7 @@ Public Class TRepCom_SugeridoDetalle
     ''' <remarks></remarks>
     Protected Overrides Sub Generar_Query()
         'Columnas costo especificas de este reporte
-        Dim CstoDetalle = New TExpOperation(New TField("D", "Costo"), Operador_Multi.Multiplicación, New TField("D", "Cantidad"))
+        Dim CstoDetalle = New TExpOperation(New TField("D", "Costo"), OperacionExp.Multiplicación, New TField("D", "Cantidad"))
 
         ' These suggestion and purchasing-centre columns are selected for every grouping type. The
         ' Select Case below only adds the Ubicacion column, the tables and the totals.
@@ -54,23 +54,23 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Encabezado", "E", True))
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TValue(_Param.Empresa))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
                     ' Both date bounds are inclusive. The creation date is compared as a
                     ' DD_MM_YYYY string, so Fecha_Inicio and Fecha_Fin must use that same format.
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), Operador_Conjunto.IN, New TConjunto(_Param.Centros_Compra))
-                    .Where(New TField("D", "Emp_Id"), Operador_Logico.Igual, New TField("S", "Emp_Id"))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                     ' The branch comes from each detail line, not from the suggestion header. The
                     ' lines of one suggestion are therefore split by the branch on each line.
-                    .Where(New TField("D", "Suc_Id"), Operador_Logico.Igual, New TField("S", "Suc_Id"))
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TField("CC", "Emp_Id"))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("CC", "Emp_Id"))
                     ' Every join also matches Emp_Id, which keeps all tables to the company in
                     ' _Param.Empresa.
-                    .Where(New TField("E", "Centro_Compras"), Operador_Logico.Igual, New TField("CC", "CC_Id"))
+                    .Where(New TField("E", "Centro_Compras"), OperadoresFiltros.Igual, New TField("CC", "CC_Id"))
 
-                    .Where(New TField("D", "Emp_Id"), Operador_Logico.Igual, New TField("E", "Emp_Id"))
-                    .Where(New TField("D", "Sugerido_Id"), Operador_Logico.Igual, New TField("E", "Sugerido_Id"))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                    .Where(New TField("D", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("E", "Sugerido_Id"))
 
                 End With
             Case 1
@@ -90,24 +90,24 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Encabezado", "E", True))
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), Operador_Conjunto.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
 
                     ' The left join keeps detail lines that have no matching supplier. An inner
                     ' join would drop them from the totals.
-                    Dim JoinProv As New TJoin(Tipo_Join.Left, "Proveedor", "P", True)
-                    JoinProv.Where(New TField("P", "Emp_Id"), Operador_Logico.Igual, New TField("D", "Emp_Id"))
-                    JoinProv.Where(New TField("P", "Prov_Id"), Operador_Logico.Igual, New TField("D", "Proveedor_Id"))
+                    Dim JoinProv As New TJoin(TTipoJoin.Left, "Proveedor", "P", True)
+                    JoinProv.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    JoinProv.Where(New TField("P", "Prov_Id"), OperadoresFiltros.Igual, New TField("D", "Proveedor_Id"))
                     _Query.From(JoinProv)
 
 
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TField("CC", "Emp_Id"))
-                    .Where(New TField("E", "Centro_Compras"), Operador_Logico.Igual, New TField("CC", "CC_Id"))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("CC", "Emp_Id"))
+                    .Where(New TField("E", "Centro_Compras"), OperadoresFiltros.Igual, New TField("CC", "CC_Id"))
 
-                    .Where(New TField("D", "Emp_Id"), Operador_Logico.Igual, New TField("E", "Emp_Id"))
-                    .Where(New TField("D", "Sugerido_Id"), Operador_Logico.Igual, New TField("E", "Sugerido_Id"))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                    .Where(New TField("D", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("E", "Sugerido_Id"))
 
                 End With
             Case 2
@@ -127,24 +127,24 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Encabezado", "E", True))
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
-                    Dim JoinProv As New TJoin(Tipo_Join.Left, "Proveedor", "P", True)
-                    JoinProv.Where(New TField("P", "Emp_Id"), Operador_Logico.Igual, New TField("D", "Emp_Id"))
-                    JoinProv.Where(New TField("P", "Prov_Id"), Operador_Logico.Igual, New TField("D", "Proveedor_Id"))
+                    Dim JoinProv As New TJoin(TTipoJoin.Left, "Proveedor", "P", True)
+                    JoinProv.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                    JoinProv.Where(New TField("P", "Prov_Id"), OperadoresFiltros.Igual, New TField("D", "Proveedor_Id"))
                     .From(JoinProv)
 
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), Operador_Comparacion.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), Operador_Conjunto.IN, New TConjunto(_Param.Centros_Compra))
-                    .Where(New TField("E", "Emp_Id"), Operador_Logico.Igual, New TField("CC", "Emp_Id"))
-                    .Where(New TField("E", "Centro_Compras"), Operador_Logico.Igual, New TField("CC", "CC_Id"))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("CC", "Emp_Id"))
+                    .Where(New TField("E", "Centro_Compras"), OperadoresFiltros.Igual, New TField("CC", "CC_Id"))
 
-                    .Where(New TField("D", "Emp_Id"), Operador_Logico.Igual, New TField("S", "Emp_Id"))
-                    .Where(New TField("D", "Suc_Id"), Operador_Logico.Igual, New TField("S", "Suc_Id"))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
 
-                    .Where(New TField("D", "Emp_Id"), Operador_Logico.Igual, New TField("E", "Emp_Id"))
-                    .Where(New TField("D", "Sugerido_Id"), Operador_Logico.Igual, New TField("E", "Sugerido_Id"))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                    .Where(New TField("D", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("E", "Sugerido_Id"))
 
                 End With
 

@@ -27,13 +27,13 @@ Public Class TRepTallerInventario
 				[When].AddWhen(New TValue(0), New TValue("Fuera del Cátalogo"))
 
 				Dim JoinArticulo As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
-				JoinArticulo.Where(New TField("B", "Emp_Id"), Operadores.Igual, New TField("A", "Emp_Id"))
-				JoinArticulo.Where(New TField("B", "Articulo_Id"), Operadores.Igual, New TField("A", "Articulo_Id"))
+				JoinArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+				JoinArticulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 				' The category and brand filters sit in the join condition, not the WHERE clause.
 				' A repair whose article fails them is kept and labelled out of catalogue, not
 				' dropped.
-				JoinArticulo.Where(New TField("B", "Categoria_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Categorias))
-				JoinArticulo.Where(New TField("B", "Marca_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Marcas))
+				JoinArticulo.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Categorias))
+				JoinArticulo.Where(New TField("B", "Marca_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Marcas))
 
 				.Selected(New TField("A", "Cliente_Nombre", "Cliente"))
 				.Selected(New TField("C", "Cliente_Telefono_Casa", "Telefono"))
@@ -51,32 +51,32 @@ Public Class TRepTallerInventario
 				.From(JoinArticulo)
 				.From(New TFrom("Taller_Cliente", "C"))
 
-				.Where(New TField("A", "Emp_Id"), Operadores.Igual, New TValue(_Param.Empresa))
-				.Where(New TField("A", "Taller_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Talleres))
+				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Talleres))
 				' Both bounds are inclusive and compare formatted strings. Fecha_Inicio and
 				' Fecha_Fin must use the FechaSQL_Inicio format for the order to hold.
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), Operadores.MayorIgual, New TValue(_Param.Fecha_Inicio))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), Operadores.MenorIgual, New TValue(_Param.Fecha_Fin))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
 				' Inclusive client id range. Clientes_Inicial greater than Clientes_Final returns
 				' no rows.
-				.Where(New TField("A", "Cliente_Id"), Operadores.MayorIgual, New TValue(_Param.Clientes_Inicial))
-				.Where(New TField("A", "Cliente_Id"), Operadores.MenorIgual, New TValue(_Param.Clientes_Final))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Clientes_Inicial))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorIgual, New TValue(_Param.Clientes_Final))
 
 				' Empty text skips the article filter. Otherwise EsArticuloId picks a
 				' contains-match on the id or on the name.
 				If _Param.ArticuloIdNombre <> "" Then
 
 					If _Param.EsArticuloId Then
-						.Where(New TField("A", "Articulo_Id"), Operadores.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
 					Else
-						.Where(New TField("A", "Articulo_Nombre"), Operadores.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
 					End If
 				End If
 
-				.Where(New TField("A", "Reparacion_Estado"), Operadores.Igual, New TValue(_Param.Estado))
+				.Where(New TField("A", "Reparacion_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
-				.Where(New TField("C", "Emp_Id"), Operadores.Igual, New TField("A", "Emp_Id"))
-				.Where(New TField("C", "Cliente_Id"), Operadores.Igual, New TField("A", "Cliente_Id"))
+				.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+				.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 			End With
 		Else
 			' Inner join through WHERE conditions. Repairs whose article is missing, or whose
@@ -98,32 +98,32 @@ Public Class TRepTallerInventario
 				.From(New TFrom("Articulo", "B"))
 				.From(New TFrom("Taller_Cliente", "C"))
 
-				.Where(New TField("A", "Emp_Id"), Operadores.Igual, New TValue(_Param.Empresa))
-				.Where(New TField("A", "Taller_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Talleres))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), Operadores.MayorIgual, New TValue(_Param.Fecha_Inicio))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), Operadores.MenorIgual, New TValue(_Param.Fecha_Fin))
-				.Where(New TField("A", "Cliente_Id"), Operadores.MayorIgual, New TValue(_Param.Clientes_Inicial))
-				.Where(New TField("A", "Cliente_Id"), Operadores.MenorIgual, New TValue(_Param.Clientes_Final))
+				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Talleres))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Clientes_Inicial))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorIgual, New TValue(_Param.Clientes_Final))
 
 				If _Param.ArticuloIdNombre <> "" Then
 
 					If _Param.EsArticuloId Then
-						.Where(New TField("A", "Articulo_Id"), Operadores.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
 					Else
-						.Where(New TField("A", "Articulo_Nombre"), Operadores.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
 					End If
 
 				End If
 
-				.Where(New TField("A", "Reparacion_Estado"), Operadores.Igual, New TValue(_Param.Estado))
+				.Where(New TField("A", "Reparacion_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
-				.Where(New TField("B", "Emp_Id"), Operadores.Igual, New TField("A", "Emp_Id"))
-				.Where(New TField("B", "Articulo_Id"), Operadores.Igual, New TField("A", "Articulo_Id"))
-				.Where(New TField("B", "Categoria_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Categorias))
-				.Where(New TField("B", "Marca_Id"), Operadores.EsUnoDeLos, New TConjunto(_Param.Marcas))
+				.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+				.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+				.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Categorias))
+				.Where(New TField("B", "Marca_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Marcas))
 
-				.Where(New TField("C", "Emp_Id"), Operadores.Igual, New TField("A", "Emp_Id"))
-				.Where(New TField("C", "Cliente_Id"), Operadores.Igual, New TField("A", "Cliente_Id"))
+				.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+				.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 			End With
 		End If
 
