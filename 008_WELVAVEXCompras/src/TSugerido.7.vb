@@ -22,9 +22,9 @@ Partial Public Class TSugerido
          If pRow("Articulo_Codigo_Padre").ToString <> "" Then
 
             _Sql.Selected(New TField("A", "Articulo_Factor_Unitario"))
-            CType(_Sql, TStandarQuery).From(New TFrom("Articulo", "A", True))
-            CType(_Sql, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-            CType(_Sql, TStandarQuery).Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
+            _Sql.From(New TFrom("Articulo", "A", True))
+            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            _Sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
 
             ' If the article or its warehouse row is missing, this branch adds nothing.
             If _Sql.Open AndAlso _Sql.RowCount > 0 Then
@@ -32,11 +32,11 @@ Partial Public Class TSugerido
                _Sql.Clear()
                _Sql.Selected(New TField("A", "AxB_Existencia"))
                _Sql.Selected(New TField("A", "AxB_Comprometido"))
-               CType(_Sql, TStandarQuery).From(New TFrom("Articulo_X_Bodega", "A", True))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow("Cedi_id")))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pRow("Bodega_Id")))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
+               _Sql.From(New TFrom("Articulo_X_Bodega", "A", True))
+               _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+               _Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow("Cedi_id")))
+               _Sql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pRow("Bodega_Id")))
+               _Sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
                If _Sql.Open AndAlso _Sql.RowCount > 0 Then _ExistxCantidad += (_Sql.Data.Rows(0).Item("AxB_Existencia") * _Factor_Unitario) - (_Sql.Data.Rows(0).Item("AxB_Comprometido") * _Factor_Unitario)
             End If
          End If
@@ -45,20 +45,20 @@ Partial Public Class TSugerido
             ' The query object is reused from the parent branch, so it must be cleared first.
             _Sql.Clear()
             _Sql.Selected(New TField("A", "Articulo_Factor_Unitario"))
-            CType(_Sql, TStandarQuery).From(New TFrom("Articulo", "A", True))
-            CType(_Sql, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-            CType(_Sql, TStandarQuery).Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Id")))
+            _Sql.From(New TFrom("Articulo", "A", True))
+            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            _Sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Id")))
             If _Sql.Open AndAlso _Sql.RowCount > 0 Then
 
                _Factor_Unitario = _Sql.Data.Rows(0).Item("Articulo_Factor_Unitario")
                _Sql.Clear()
                _Sql.Selected(New TField("A", "AxB_Existencia"))
                _Sql.Selected(New TField("A", "AxB_Comprometido"))
-               CType(_Sql, TStandarQuery).From(New TFrom("Articulo_X_Bodega", "A", True))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow("Cedi_id")))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pRow("Bodega_Id")))
-               CType(_Sql, TStandarQuery).Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Hijo")))
+               _Sql.From(New TFrom("Articulo_X_Bodega", "A", True))
+               _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+               _Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow("Cedi_id")))
+               _Sql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pRow("Bodega_Id")))
+               _Sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Hijo")))
                If _Sql.Open AndAlso _Sql.RowCount > 0 Then _ExistxCantidad += (_Sql.Data.Rows(0).Item("AxB_Existencia") / _Factor_Unitario) - (_Sql.Data.Rows(0).Item("AxB_Comprometido") / _Factor_Unitario)
             End If
          End If
@@ -189,11 +189,11 @@ Partial Public Class TSugerido
                .Table = _TablaTemp
                .SetValue("Articulo_Id", New TField("B", "Articulo_Id"))
 
-               CType(.Self, TStandarQuery).From(New TFrom(_TablaTemp, "A", True))
-               CType(.Self, TStandarQuery).From(_Join1)
+               .From(New TFrom(_TablaTemp, "A", True))
+               .From(_Join1)
 
-               If Not CType(.Self, TModify).Execute Then
-                  Throw New Exception(CType(.Self, TSql).MSG_Error)
+               If Not .Execute Then
+                  Throw New Exception(.MSG_Error)
                End If
             End With
 
@@ -204,14 +204,14 @@ Partial Public Class TSugerido
                With New TQuery(_Transaccion.Conexion)
                   .Selected(New TIsNull(New TMin(New TField("S", "Suc_Id")), New TValue(0), "CEDI_Id"))
 
-                  CType(.Self, TStandarQuery).From(New TFrom("Sucursal", "S", True))
-                  CType(.Self, TStandarQuery).Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-                  CType(.Self, TStandarQuery).Where(New TField("S", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
+                  .From(New TFrom("Sucursal", "S", True))
+                  .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                  .Where(New TField("S", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
 
                   If .Open Then
                      If .RowCount > 0 Then _Cols.CEDI_Id = .Data.Rows(0).Item("CEDI_Id")
                   Else
-                     Throw New Exception("Obtiene el CEDI menor: " & CType(.Self, TSql).MSG_Error)
+                     Throw New Exception("Obtiene el CEDI menor: " & .MSG_Error)
                   End If
                End With
             End If
@@ -256,7 +256,7 @@ Partial Public Class TSugerido
                      .Selected(New TField("A", "Articulo_Id"))
                      .Selected(New TField("A", _columna, "Cantidad"))
 
-                     CType(.Self, TStandarQuery).From(New TFrom(_TablaTemp, "A", True))
+                     .From(New TFrom(_TablaTemp, "A", True))
 
                      With _Insert
                         .Clear()
@@ -272,10 +272,10 @@ Partial Public Class TSugerido
                         .Into("Articulo_Codigo_Padre", New TValue(""))
                         .Into("Cantidad", New TField("Cantidad"))
 
-                        CType(.Self, TStandarQuery).From(New TFrom(_Query, "A"))
+                        .From(New TFrom(_Query, "A"))
 
-                        If Not CType(.Self, TModify).Execute() Then
-                           Throw New Exception(CType(.Self, TSql).MSG_Error)
+                        If Not .Execute() Then
+                           Throw New Exception(.MSG_Error)
                         End If
                      End With
 
@@ -317,10 +317,10 @@ Partial Public Class TSugerido
             .Selected(New TField("A", "Articulo_Activo"))
             .Selected(New TIsNull(New TField("B", "Bodega_Id"), New TValue(0)))
 
-            CType(.Self, TStandarQuery).From(New TFrom("Articulo", "A", True))
-            CType(.Self, TStandarQuery).From(_Join1)
-            CType(.Self, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-            CType(.Self, TStandarQuery).Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
+            .From(New TFrom("Articulo", "A", True))
+            .From(_Join1)
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
 
             If .Open Then
                ' Clear discards earlier results, and callers read this single table from _Data.
@@ -329,7 +329,7 @@ Partial Public Class TSugerido
                _MsgError = ""
                Return True
             Else
-               _MsgError = CType(.Self, TSql).MSG_Error
+               _MsgError = .MSG_Error
                Return False
             End If
          End With
@@ -349,16 +349,16 @@ Partial Public Class TSugerido
          With New TQuery(_Transaccion.Conexion)
             .Selected(New TField("A", "Sugerido_Estado"))
 
-            CType(.Self, TStandarQuery).From(New TFrom("Sugerido_Encabezado", "A", True))
-            CType(.Self, TStandarQuery).Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-            CType(.Self, TStandarQuery).Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            .From(New TFrom("Sugerido_Encabezado", "A", True))
+            .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            .Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
 
             If .Open Then
                If .RowCount > 0 AndAlso .Data.Rows(0).Item("Sugerido_Estado") = "AP" Then
                   Return True
                End If
             Else
-               _MsgError = CType(.Self, TSql).MSG_Error
+               _MsgError = .MSG_Error
             End If
          End With
       Catch ex As Exception
@@ -375,9 +375,9 @@ Partial Public Class TSugerido
             .Selected(New TField("A", "Articulo_Id"))
             .Selected(New TField("A", "Articulo_Activo"))
 
-            CType(.Self, TStandarQuery).From(New TFrom("Articulo", "A", True))
-            CType(.Self, TStandarQuery).Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-            CType(.Self, TStandarQuery).Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
+            .From(New TFrom("Articulo", "A", True))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
 
             If .Open Then
                Clear()
@@ -385,7 +385,7 @@ Partial Public Class TSugerido
                _MsgError = ""
                Return True
             Else
-               _MsgError = CType(.Self, TSql).MSG_Error
+               _MsgError = .MSG_Error
                Return False
             End If
          End With
@@ -405,13 +405,13 @@ Partial Public Class TSugerido
             .Table = "Sugerido_Encabezado"
             .SetValue("Sugerido_Estado", New TValue(_Cols.Estado))
 
-            CType(.Self, TStandarQuery).Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
-            CType(.Self, TStandarQuery).Where(New TField("Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            .Where(New TField("Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
 
-            If CType(.Self, TModify).Execute() Then
+            If .Execute() Then
                Return True
             Else
-               _MsgError = CType(.Self, TSql).MSG_Error
+               _MsgError = .MSG_Error
                Return False
             End If
          End With
