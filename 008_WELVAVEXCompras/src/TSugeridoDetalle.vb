@@ -116,9 +116,9 @@ Public Class TSugeridoDetalle
             Upd.SetValue("Descuento", New TValue(_Cols.Descuento))
             Upd.SetValue("ABC", New TValue(_Cols.ABC))
 
-            Upd.Where(New TField("Emp_ID"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Upd.Where(New TField("Sugerido_ID"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-            Upd.Where(New TField("Linea_ID"), Filtros.Igual, New TValue(_Cols.Linea_ID))
+            Upd.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Upd.Where(New TField("Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            Upd.Where(New TField("Linea_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Linea_ID))
 
             If Upd.Execute Then
                 Return True
@@ -140,8 +140,8 @@ Public Class TSugeridoDetalle
         Try
             Dim Del As New TDelete(_Transaccion.Conexion)
             Del.Table = "Sugerido_Detalle"
-            Del.Where(New TField("Emp_ID"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Del.Where(New TField("Sugerido_ID"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+            Del.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Del.Where(New TField("Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
 
             If Del.Execute Then
                 Return True
@@ -184,9 +184,9 @@ Public Class TSugeridoDetalle
             Qry.Selected(New TField("A", "Descuento"))
             Qry.Selected(New TField("A", "ABC"))
             Qry.From(New TFrom("Sugerido_Detalle", "A", True))
-            Qry.Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("A", "Sugerido_ID"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-            Qry.Where(New TField("A", "Linea_ID"), Filtros.Igual, New TValue(_Cols.Linea_ID))
+            Qry.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            Qry.Where(New TField("A", "Linea_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Linea_ID))
 
             If Qry.Open() Then
                 If Qry.RowCount > 0 Then
@@ -227,10 +227,10 @@ Public Class TSugeridoDetalle
             Dim Jn_Proveedor As TJoin
             Dim CaseProvedor As TCase
 
-            If Not Param.TipoElemento = TipoBusqueda.Articulo Then
+            If Not Param.TipoElemento = TParam.Articulo Then
                 Jn_Proveedor = New TJoin(TTipoJoin.Left, "Proveedor", "D", True)
-                Jn_Proveedor.Where(New TField("D", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                Jn_Proveedor.Where(New TField("D", "Prov_Id"), Filtros.Igual, New TField("A", "Proveedor_Id"))
+                Jn_Proveedor.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Jn_Proveedor.Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Proveedor_Id"))
                 '-------------------------caso
                 CaseProvedor = New TCase(New TIsNull(New TField("D", "Prov_Nombre"), New TValue("")), New TConcat("A", "Proveedor_Id", "D", "Prov_Nombre", "Prov", "-"), "Prov")
                 ' A NULL or empty supplier name becomes "Sin Asignar". Any other name is shown
@@ -240,16 +240,16 @@ Public Class TSugeridoDetalle
 
             '----------
             Dim Jn_Articulos As New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
-            Jn_Articulos.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Jn_Articulos.Where(New TField("B", "Articulo_ID"), Filtros.Igual, New TField("A", "Articulo_ID"))
+            Jn_Articulos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Jn_Articulos.Where(New TField("B", "Articulo_ID"), OperadoresFiltros.Igual, New TField("A", "Articulo_ID"))
 
             Dim Jn_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "C", True)
-            Jn_Sucursal.Where(New TField("C", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Jn_Sucursal.Where(New TField("C", "Suc_Id"), Filtros.Igual, New TField("A", "Suc_Id"))
+            Jn_Sucursal.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Jn_Sucursal.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
             Dim Jn_Casa As New TJoin(TTipoJoin.Inner, "Casa", "H", True)
-            Jn_Casa.Where(New TField("H", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Jn_Casa.Where(New TField("H", "Casa_Id"), Filtros.Igual, New TField("A", "Casa_Id"))
+            Jn_Casa.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Jn_Casa.Where(New TField("H", "Casa_Id"), OperadoresFiltros.Igual, New TField("A", "Casa_Id"))
 
             Dim ClsPresent As New TQuery(_Transaccion.Conexion)
 
@@ -286,7 +286,7 @@ Public Class TSugeridoDetalle
             ClsPresent.Selected(New TCostoNetoCompras("A", "Costo", "A", "ProntoPago", "A", "Descuento", "CN"))
             ClsPresent.Selected(New TField("A", "Bonificacion_Monto", "Bonif"))
             '-------------------------proveedor
-            If Param.TipoElemento = TipoBusqueda.Articulo Then
+            If Param.TipoElemento = TParam.Articulo Then
                 ClsPresent.Selected(New TValue("Sin Asignar", "Prov"))
                 ClsPresent.Selected(New TField("A", "Factor_Empaque", "Factor"))
             Else
@@ -299,44 +299,44 @@ Public Class TSugeridoDetalle
             ClsPresent.From(Jn_Sucursal)
             ClsPresent.From(Jn_Casa)
 
-            If Not Param.TipoElemento = TipoBusqueda.Articulo Then
+            If Not Param.TipoElemento = TParam.Articulo Then
                 ClsPresent.From(Jn_Proveedor)
             End If
 
-            ClsPresent.Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(Param.Empresa))
+            ClsPresent.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             ' A value of zero or less in Sucursal, Proveedor, Categoria, Subcategoria or Casa
             ' means no filter on that field. An ABC value of "T" means every class.
             If Param.Sucursal > 0 Then
-                ClsPresent.Where(New TField("A", "Suc_Id"), Filtros.Igual, New TValue(Param.Sucursal))
+                ClsPresent.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
 
-            ClsPresent.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(Param.Id))
+            ClsPresent.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             If Param.Proveedor > 0 Then
-                ClsPresent.Where(New TField("A", "Proveedor_Id"), Filtros.Igual, New TValue(Param.Proveedor))
+                ClsPresent.Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
             End If
 
             If Param.Categoria > 0 Then
-                ClsPresent.Where(New TField("B", "Categoria_Id"), Filtros.Igual, New TValue(Param.Categoria))
+                ClsPresent.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
             End If
 
             If Param.Subcategoria > 0 Then
-                ClsPresent.Where(New TField("B", "Subcategoria_Id"), Filtros.Igual, New TValue(Param.Subcategoria))
+                ClsPresent.Where(New TField("B", "Subcategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Subcategoria))
             End If
 
             If Param.Casa > 0 Then
-                ClsPresent.Where(New TField("B", "Casa_Id"), Filtros.Igual, New TValue(Param.Casa))
+                ClsPresent.Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TValue(Param.Casa))
             End If
 
             If Not Param.ABC = "T" Then
-                ClsPresent.Where(New TField("A", "ABC"), Filtros.Igual, New TValue(Param.ABC))
+                ClsPresent.Where(New TField("A", "ABC"), OperadoresFiltros.Igual, New TValue(Param.ABC))
             End If
 
             ' The article filter depends on TipoFiltro, which is separate from TipoElemento,
             ' the value that decides the supplier column.
             If Param.TipoFiltro = TParam.Articulo Then
-                ClsPresent.Where(New TField("A", "Articulo_Id"), Filtros.Igual, New TValue(Param.Articulo))
+                ClsPresent.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
             End If
 
             If ClsPresent.Open Then
@@ -411,20 +411,20 @@ Public Class TSugeridoDetalle
                 .From(New TFrom("Articulo", "B", True))
                 .From(New TFrom("Casa", "C", True))
 
-                .Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(Param.Empresa))
-                If Param.Sucursal > 0 Then .Where(New TField("A", "Suc_Id"), Filtros.Igual, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(Param.Id))
+                .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                If Param.Sucursal > 0 Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-                If Param.Proveedor > 0 Then .Where(New TField("A", "Proveedor_Id"), Filtros.Igual, New TValue(Param.Proveedor))
-                .Where(New TField("B", "Emp_ID"), Filtros.Igual, New TField("A", "Emp_ID"))
-                .Where(New TField("B", "Articulo_ID"), Filtros.Igual, New TField("A", "Articulo_ID"))
-                .Where(New TField("C", "Emp_ID"), Filtros.Igual, New TField("A", "Emp_ID"))
-                .Where(New TField("C", "Casa_Id"), Filtros.Igual, New TField("A", "Casa_Id"))
+                If Param.Proveedor > 0 Then .Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+                .Where(New TField("B", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+                .Where(New TField("B", "Articulo_ID"), OperadoresFiltros.Igual, New TField("A", "Articulo_ID"))
+                .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+                .Where(New TField("C", "Casa_Id"), OperadoresFiltros.Igual, New TField("A", "Casa_Id"))
 
-                If Param.Categoria > 0 Then .Where(New TField("B", "Categoria_Id"), Filtros.Igual, New TValue(Param.Categoria))
-                If Param.Subcategoria > 0 Then .Where(New TField("B", "Subcategoria_Id"), Filtros.Igual, New TValue(Param.Subcategoria))
-                If Param.Casa > 0 Then .Where(New TField("B", "Casa_Id"), Filtros.Igual, New TValue(Param.Casa))
-                If Not Param.ABC = "T" Then .Where(New TField("A", "ABC"), Filtros.Igual, New TValue(Param.ABC))
+                If Param.Categoria > 0 Then .Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
+                If Param.Subcategoria > 0 Then .Where(New TField("B", "Subcategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Subcategoria))
+                If Param.Casa > 0 Then .Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TValue(Param.Casa))
+                If Not Param.ABC = "T" Then .Where(New TField("A", "ABC"), OperadoresFiltros.Igual, New TValue(Param.ABC))
             End With
 
             '---------------------------se crea un query vacio para hacer la union
@@ -463,24 +463,24 @@ Public Class TSugeridoDetalle
                 .From(New TFrom("Articulo", "B", True))
                 .From(New TFrom("Casa", "C", True))
 
-                .Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(Param.Empresa))
-                If Param.Sucursal > 0 Then .Where(New TField("A", "Suc_Id"), Filtros.Igual, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(Param.Id))
+                .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                If Param.Sucursal > 0 Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ' Only this branch is limited to Cantidad > 0, so CB, Des and CN average just
                 ' the lines actually being ordered. Sums such as Sug and Exist still count
                 ' every line.
-                .Where(New TField("A", "Cantidad"), Filtros.Mayor, New TValue(0))
+                .Where(New TField("A", "Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
 
-                If Param.Proveedor > 0 Then .Where(New TField("A", "Proveedor_Id"), Filtros.Igual, New TValue(Param.Proveedor))
-                .Where(New TField("B", "Emp_ID"), Filtros.Igual, New TField("A", "Emp_ID"))
-                .Where(New TField("B", "Articulo_ID"), Filtros.Igual, New TField("A", "Articulo_ID"))
-                .Where(New TField("C", "Emp_ID"), Filtros.Igual, New TField("A", "Emp_ID"))
-                .Where(New TField("C", "Casa_Id"), Filtros.Igual, New TField("A", "Casa_Id"))
+                If Param.Proveedor > 0 Then .Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+                .Where(New TField("B", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+                .Where(New TField("B", "Articulo_ID"), OperadoresFiltros.Igual, New TField("A", "Articulo_ID"))
+                .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+                .Where(New TField("C", "Casa_Id"), OperadoresFiltros.Igual, New TField("A", "Casa_Id"))
 
-                If Param.Categoria > 0 Then .Where(New TField("B", "Categoria_Id"), Filtros.Igual, New TValue(Param.Categoria))
-                If Param.Subcategoria > 0 Then .Where(New TField("B", "Subcategoria_Id"), Filtros.Igual, New TValue(Param.Subcategoria))
-                If Param.Casa > 0 Then .Where(New TField("B", "Casa_Id"), Filtros.Igual, New TValue(Param.Casa))
-                If Not Param.ABC = "T" Then .Where(New TField("A", "ABC"), Filtros.Igual, New TValue(Param.ABC))
+                If Param.Categoria > 0 Then .Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
+                If Param.Subcategoria > 0 Then .Where(New TField("B", "Subcategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Subcategoria))
+                If Param.Casa > 0 Then .Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TValue(Param.Casa))
+                If Not Param.ABC = "T" Then .Where(New TField("A", "ABC"), OperadoresFiltros.Igual, New TValue(Param.ABC))
             End With
 
             ' UNION ALL keeps every row from both branches. A plain UNION would drop a cost
@@ -567,10 +567,10 @@ Public Class TSugeridoDetalle
                     Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
                     Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                     Qry.From(New TFrom("Sucursal", "B", True))
-                    Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                    Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-                    Qry.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                    Qry.Where(New TField("B", "Suc_Id"), Filtros.Igual, New TField("A", "Suc_Id"))
+                    Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                    Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+                    Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    Qry.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
                 Case 1
                     If pEsTipoCEDI Then
                         ' In a CEDI suggested order, Proveedor_Id holds a branch id, so the
@@ -587,11 +587,11 @@ Public Class TSugeridoDetalle
                         ' The left join keeps lines whose supplier has no match. The case then
                         ' shows them as "Sin Asignar" instead of dropping them.
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
-                        JnProv.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                        JnProv.Where(New TField("B", "Suc_Id"), Filtros.Igual, New TField("A", "Proveedor_Id"))
+                        JnProv.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                        JnProv.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Proveedor_Id"))
                         Qry.From(JnProv)
-                        Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                        Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+                        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                        Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
                         Qry.OrdenBy("", "Ubicación", TipoOrden.Asc)
                     Else
                         Dim CaseProveedor As New TCase(New TIsNull(New TField("B", "Prov_Nombre", ""), New TValue("")), New TField("B", "Prov_Nombre"), "Ubicación")
@@ -603,11 +603,11 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
                         Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Proveedor", "B", True)
-                        JnProv.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                        JnProv.Where(New TField("B", "Prov_Id"), Filtros.Igual, New TField("A", "Proveedor_Id"))
+                        JnProv.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                        JnProv.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Proveedor_Id"))
                         Qry.From(JnProv)
-                        Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                        Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+                        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                        Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
                         Qry.OrdenBy("", "Ubicación", TipoOrden.Asc)
                     End If
                 Case 2
@@ -624,13 +624,13 @@ Public Class TSugeridoDetalle
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
-                        JnProv.Where(New TField("C", "Emp_Id"), Filtros.Igual, New TField("B", "Emp_Id"))
-                        JnProv.Where(New TField("C", "Suc_Id"), Filtros.Igual, New TField("B", "Proveedor_Id"))
+                        JnProv.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                        JnProv.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Proveedor_Id"))
                         Qry.From(JnProv)
-                        Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                        Qry.Where(New TField("B", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-                        Qry.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                        Qry.Where(New TField("B", "Suc_Id"), Filtros.Igual, New TField("A", "Suc_Id"))
+                        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                        Qry.Where(New TField("B", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+                        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                        Qry.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
                     Else
                         Dim CaseProveedor As New TCase(New TIsNull(New TField("C", "Prov_Nombre", ""), New TValue("")), New TField("C", "Prov_Nombre"), "")
                         CaseProveedor.AddWhen(New TValue(""), New TValue("Sin Asignar"))
@@ -642,13 +642,13 @@ Public Class TSugeridoDetalle
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Proveedor", "C", True)
-                        JnProv.Where(New TField("C", "Emp_Id"), Filtros.Igual, New TField("B", "Emp_Id"))
-                        JnProv.Where(New TField("C", "Prov_Id"), Filtros.Igual, New TField("B", "Proveedor_Id"))
+                        JnProv.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                        JnProv.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField("B", "Proveedor_Id"))
                         Qry.From(JnProv)
-                        Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                        Qry.Where(New TField("B", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-                        Qry.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-                        Qry.Where(New TField("B", "Suc_Id"), Filtros.Igual, New TField("A", "Suc_Id"))
+                        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                        Qry.Where(New TField("B", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+                        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                        Qry.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
                     End If
             End Select
 
@@ -695,17 +695,17 @@ Public Class TSugeridoDetalle
                 Upd.Table = "Sugerido_Detalle"
                 Upd.SetValue("Cantidad", New TValue(dr("Cant")))
                 Upd.SetValue("Bonificado", New TValue(dr("Bon")))
-                Upd.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
+                Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
                 ' Suc is read in the "id-name" form built by List's TConcat. The text before
                 ' the first "-" becomes the branch id, so "12-Central" gives 12. A value
                 ' without "-" makes Substring fail, the Catch runs, and the method returns
                 ' False.
-                Upd.Where(New TField("Suc_Id"), Filtros.Igual, New TValue(CInt(dr("Suc").ToString.Substring(0, dr("Suc").ToString.IndexOf("-")))))
-                Upd.Where(New TField("Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+                Upd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(CInt(dr("Suc").ToString.Substring(0, dr("Suc").ToString.IndexOf("-")))))
+                Upd.Where(New TField("Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
                 ' The article comes from _Cols.Articulo_ID, not from the row, so every row
                 ' updates the same article in its own branch. The caller sets Articulo_ID
                 ' first.
-                Upd.Where(New TField("Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+                Upd.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
                 If Not Upd.Execute Then
                     _MsgError = Upd.MSG_Error
                     Return False
@@ -731,9 +731,9 @@ Public Class TSugeridoDetalle
                 Upd.Clear()
                 Upd.Table = "Sugerido_Detalle"
                 Upd.SetValue("Cantidad", New TValue(dr("Cant")))
-                Upd.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                Upd.Where(New TField("Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-                Upd.Where(New TField("Articulo_Id"), Filtros.Igual, New TValue(dr("Articulo_Id")))
+                Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                Upd.Where(New TField("Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+                Upd.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(dr("Articulo_Id")))
 
                 If Not Upd.Execute Then
                     _MsgError = Upd.MSG_Error
@@ -767,11 +767,11 @@ Public Class TSugeridoDetalle
 
             Qry.From(New TFrom("Articulo_x_Proveedor", "A", True))
             Qry.From(New TFrom("Proveedor", "B", True))
-            Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("A", "Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
-            Qry.Where(New TField("A", "Prov_Id"), Filtros.In, New TConjunto(ObtenerProveedores))
-            Qry.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Qry.Where(New TField("B", "Prov_Id"), Filtros.Igual, New TField("A", "Prov_Id"))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
+            Qry.Where(New TField("A", "Prov_Id"), OperadoresFiltros.In, New TConjunto(ObtenerProveedores))
+            Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
             If Qry.Open Then
                 _Eof = Qry.RowCount <= 0
@@ -803,11 +803,11 @@ Public Class TSugeridoDetalle
                 Qry.Selected(New TField("B", "Prov_Nombre", "Nombre"))
                 Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                 Qry.From(New TFrom("Proveedor", "B", True))
-                Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-                Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-                Qry.Where(New TField("A", "Proveedor_Id"), Filtros.In, New TConjunto(ProvsID))
-                Qry.Where(New TField("B", "Prov_Id"), Filtros.Igual, New TField("A", "Proveedor_Id"))
-                Qry.Where(New TField("B", "Prov_Extranjero"), Filtros.Igual, New TValue(1))
+                Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+                Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+                Qry.Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.In, New TConjunto(ProvsID))
+                Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Proveedor_Id"))
+                Qry.Where(New TField("B", "Prov_Extranjero"), OperadoresFiltros.Igual, New TValue(1))
                 If Qry.Open Then
                     _Eof = Qry.RowCount <= 0
                     Me.Clear()
@@ -840,9 +840,9 @@ Public Class TSugeridoDetalle
             Dim Qry As New TQuery(Me._Transaccion.Conexion)
             Qry.Selected(New TField("A", "Proveedor_Id", "Prov"))
             Qry.From(New TFrom("Sugerido_Detalle", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-            Qry.Where(New TField("A", "Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
             If Qry.Open Then
                 _Cols.Proveedor_ID = Qry.Data.Rows(0).Item("Prov")
                 Return True
@@ -867,13 +867,13 @@ Public Class TSugeridoDetalle
             Qry.From(New TFrom("Proveedor", "P", True))
             Qry.From(New TFrom("Articulo_x_Proveedor", "AXP", True))
             Qry.From(New TFrom("Articulo_Bonificacion", "B", True))
-            Qry.Where(New TField("P", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("AXP", "Emp_Id"), Filtros.Igual, New TField("P", "Emp_Id"))
-            Qry.Where(New TField("AXP", "Prov_Id"), Filtros.Igual, New TField("P", "Prov_Id"))
-            Qry.Where(New TField("AXP", "Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
-            Qry.Where(New TField("B", "Emp_Id"), Filtros.Igual, New TField("AXP", "Emp_Id"))
-            Qry.Where(New TField("B", "Prov_Id"), Filtros.Igual, New TField("AXP", "Prov_Id"))
-            Qry.Where(New TField("B", "Articulo_Id"), Filtros.Igual, New TField("AXP", "Articulo_Id"))
+            Qry.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("AXP", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
+            Qry.Where(New TField("AXP", "Prov_Id"), OperadoresFiltros.Igual, New TField("P", "Prov_Id"))
+            Qry.Where(New TField("AXP", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
+            Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXP", "Emp_Id"))
+            Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("AXP", "Prov_Id"))
+            Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXP", "Articulo_Id"))
             Qry.OrdenBy("P", "Prov_Nombre", TipoOrden.Asc)
             Qry.OrdenBy("B", "Bonificacion_Cantidad", TipoOrden.Asc)
             If Qry.Open Then
@@ -919,8 +919,8 @@ Public Class TSugeridoDetalle
 
             Qry.Selected(New TField("Agencia_Id"))
             Qry.From(New TFrom("Proveedor_Agencia", "A", True))
-            Qry.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("Prov_Id"), Filtros.Igual, New TValue(_Cols.Proveedor_ID))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_ID))
 
             If Qry.Open Then
                 ' Only the first agency row is used. A supplier with no agency keeps
@@ -937,10 +937,10 @@ Public Class TSugeridoDetalle
             Qry.Clear()
             Qry.Selected(New TField("AxPA_Costo"))
             Qry.From(New TFrom("Articulo_x_Proveedor_Agencia", "A", True))
-            Qry.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
-            Qry.Where(New TField("Prov_Id"), Filtros.Igual, New TValue(_Cols.Proveedor_ID))
-            Qry.Where(New TField("Agencia_Id"), Filtros.Igual, New TValue(Agencia_ID))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
+            Qry.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_ID))
+            Qry.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(Agencia_ID))
 
             If Qry.Open Then
                 ' With no cost row for the article, supplier and agency, Costo stays 0, and
@@ -953,32 +953,32 @@ Public Class TSugeridoDetalle
             ' One join object is added to both discount queries below, so a change to its
             ' conditions affects both.
             Dim Jn As New TJoin(TTipoJoin.Inner, "Articulo_Prov_Agencia_Descuento", "A", True)
-            Jn.Where(New TField("D", "Emp_Id"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Jn.Where(New TField("D", "DefDesc_Id"), Filtros.Igual, New TField("A", "DefDesc_Id"))
+            Jn.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Jn.Where(New TField("D", "DefDesc_Id"), OperadoresFiltros.Igual, New TField("A", "DefDesc_Id"))
 
             QryProv.Selected(New TField("A", "DefDesc_Id"))
             QryProv.Selected(New TField("A", "Detalle_Porcentaje"))
             QryProv.From(New TFrom("Prov_Def_Descuentos", "D", True))
             QryProv.From(Jn)
-            QryProv.Where(New TField("D", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            QryProv.Where(New TField("D", "DefDesc_Aplica_Fecha"), Filtros.Igual, New TValue(0))
-            QryProv.Where(New TField("A", "Prov_Id"), Filtros.Igual, New TValue(_Cols.Proveedor_ID))
-            QryProv.Where(New TField("A", "Agencia_Id"), Filtros.Igual, New TValue(Agencia_ID))
-            QryProv.Where(New TField("A", "Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+            QryProv.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            QryProv.Where(New TField("D", "DefDesc_Aplica_Fecha"), OperadoresFiltros.Igual, New TValue(0))
+            QryProv.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_ID))
+            QryProv.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Agencia_ID))
+            QryProv.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
 
             QryProvFecha.Selected(New TField("A", "DefDesc_Id"))
             QryProvFecha.Selected(New TField("A", "Detalle_Porcentaje"))
             QryProvFecha.From(New TFrom("Prov_Def_Descuentos", "D", True))
             QryProvFecha.From(Jn)
-            QryProvFecha.Where(New TField("D", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            QryProvFecha.Where(New TField("D", "DefDesc_Aplica_Fecha"), Filtros.Igual, New TValue(1))
+            QryProvFecha.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            QryProvFecha.Where(New TField("D", "DefDesc_Aplica_Fecha"), OperadoresFiltros.Igual, New TValue(1))
             ' Today's date comes from the database server as yyyymmdd (SQL Server style 112).
             ' Both bounds are inclusive, so a discount dated from today through today applies.
-            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Inicial"), Filtros.Menor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
-            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Final"), Filtros.Mayor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
-            QryProvFecha.Where(New TField("A", "Prov_Id"), Filtros.Igual, New TValue(_Cols.Proveedor_ID))
-            QryProvFecha.Where(New TField("A", "Agencia_Id"), Filtros.Igual, New TValue(Agencia_ID))
-            QryProvFecha.Where(New TField("A", "Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.Menor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
+            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
+            QryProvFecha.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_ID))
+            QryProvFecha.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Agencia_ID))
+            QryProvFecha.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
 
             ' The undated discounts (DefDesc_Aplica_Fecha = 0) and today's dated ones (= 1)
             ' are combined. This union feeds both the total percentage and the insert of the
@@ -1005,9 +1005,9 @@ Public Class TSugeridoDetalle
             ' calls leave a single set. The filter has no Suc_ID, so it clears the article's
             ' discounts for every branch.
             Del.Table = "Sugerido_Descuento"
-            Del.Where(New TField("Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Del.Where(New TField("Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-            Del.Where(New TField("Articulo_Id"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+            Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Del.Where(New TField("Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            Del.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
             If Not Del.Execute Then
                 Throw New Exception(Del.MSG_Error)
             End If
@@ -1018,12 +1018,12 @@ Public Class TSugeridoDetalle
             Upd.SetValue("Proveedor_ID", New TValue(_Cols.Proveedor_ID))
             Upd.SetValue("Costo", New TValue(Costo))
             Upd.SetValue("Descuento", New TValue(Descuento))
-            Upd.Where(New TField("Emp_ID"), Filtros.Igual, New TValue(_Cols.Emp_ID))
+            Upd.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
             ' With Suc_ID = 0 the update covers the article's lines in every branch of the
             ' suggested order. A positive Suc_ID limits it to that branch.
-            If _Cols.Suc_ID > 0 Then Upd.Where(New TField("Suc_ID"), Filtros.Igual, New TValue(_Cols.Suc_ID))
-            Upd.Where(New TField("Sugerido_ID"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
-            Upd.Where(New TField("Articulo_ID"), Filtros.Igual, New TValue(_Cols.Articulo_ID))
+            If _Cols.Suc_ID > 0 Then Upd.Where(New TField("Suc_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_ID))
+            Upd.Where(New TField("Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
+            Upd.Where(New TField("Articulo_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
 
             If Not Upd.Execute Then
                 Throw New Exception(Upd.MSG_Error)
@@ -1076,18 +1076,18 @@ Public Class TSugeridoDetalle
             Del.Table = "Sugerido_Detalle"
             Del.From(New TFrom("Sugerido_Detalle", "A", True))
             Del.From(New TFrom("Articulo", "B", True))
-            Del.Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(pParam.Empresa))
-            Del.Where(New TField("A", "Sugerido_ID"), Filtros.Igual, New TValue(pParam.Id))
-            If pParam.Sucursal > 0 Then Del.Where(New TField("A", "Suc_ID"), Filtros.Igual, New TValue(pParam.Sucursal))
-            If pParam.Proveedor > 0 Then Del.Where(New TField("A", "Proveedor_ID"), Filtros.Igual, New TValue(pParam.Proveedor))
-            Del.Where(New TField("B", "Emp_ID"), Filtros.Igual, New TField("A", "Emp_Id"))
-            Del.Where(New TField("B", "Articulo_ID"), Filtros.Igual, New TField("A", "Articulo_Id"))
+            Del.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            Del.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(pParam.Id))
+            If pParam.Sucursal > 0 Then Del.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
+            If pParam.Proveedor > 0 Then Del.Where(New TField("A", "Proveedor_ID"), OperadoresFiltros.Igual, New TValue(pParam.Proveedor))
+            Del.Where(New TField("B", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Del.Where(New TField("B", "Articulo_ID"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             If pParam.Categoria > 0 Then
-                Del.Where(New TField("B", "Categoria_ID"), Filtros.Igual, New TValue(pParam.Categoria))
-                If pParam.Subcategoria > 0 Then Del.Where(New TField("B", "Subcategoria_ID"), Filtros.Igual, New TValue(pParam.Subcategoria))
+                Del.Where(New TField("B", "Categoria_ID"), OperadoresFiltros.Igual, New TValue(pParam.Categoria))
+                If pParam.Subcategoria > 0 Then Del.Where(New TField("B", "Subcategoria_ID"), OperadoresFiltros.Igual, New TValue(pParam.Subcategoria))
             End If
-            If pParam.Casa > 0 Then Del.Where(New TField("B", "Casa_Id"), Filtros.Igual, New TValue(pParam.Casa))
-            If Not pParam.ABC = "T" Then Del.Where(New TField("B", "Articulo_ABC"), Filtros.Igual, New TValue(pParam.ABC))
+            If pParam.Casa > 0 Then Del.Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TValue(pParam.Casa))
+            If Not pParam.ABC = "T" Then Del.Where(New TField("B", "Articulo_ABC"), OperadoresFiltros.Igual, New TValue(pParam.ABC))
 
             If Del.Execute Then
                 Return True
@@ -1114,7 +1114,7 @@ Public Class TSugeridoDetalle
             qry.Selected(New TField("A", "Entrega_Id", "Id"))
             qry.Selected(New TField("A", "Entrega_Nombre", "Nombre"))
             qry.From(New TFrom("Entrega_Direcciones", "A", True))
-            qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
+            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
 
             If qry.Open Then
                 qry.Data.TableName = "Direcciones"
@@ -1145,8 +1145,8 @@ Public Class TSugeridoDetalle
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("A", "Sugerido_Parametros"))
             Qry.From(New TFrom("Sugerido_Encabezado", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-            Qry.Where(New TField("A", "Sugerido_Id"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
             If Qry.Open() Then
                 SugeridoParametros = Qry.Data.Rows(0).Item(0)
             End If
@@ -1224,8 +1224,8 @@ Public Class TSugeridoDetalle
         Dim Qry As New TQuery(_Transaccion.Conexion)
         Qry.Selected(New TMax(New TField("A", "Linea_Id"), "Maximo"))
         Qry.From(New TFrom("Sugerido_Detalle", "A", True))
-        Qry.Where(New TField("A", "Emp_ID"), Filtros.Igual, New TValue(_Cols.Emp_ID))
-        Qry.Where(New TField("A", "Sugerido_ID"), Filtros.Igual, New TValue(_Cols.Sugerido_ID))
+        Qry.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+        Qry.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
         If Qry.Open Then
             If IsDBNull(Qry.Data.Rows(0).Item("Maximo")) Then
                 GetNext_Identity = 1
