@@ -849,7 +849,7 @@ Public Class TCediInterfazMasiva
             End With
 
             With vUpdate
-                CType(vUpdate, TModify).Table = "Inv_Despacho_Detalle"
+                vUpdate.Table = "Inv_Despacho_Detalle"
 
                 .From(New TFrom("Inv_Despacho_Detalle", True))
                 .From(vJoin_Articulo)
@@ -867,7 +867,7 @@ Public Class TCediInterfazMasiva
                 ' row to pUnidad_Default is not updated and keeps its previous unit and value.
                 .Where(New TField("U", "Unidad_Id"), OperadoresFiltros.filIgual, New TValue(pUnidad_Default))
 
-                If Not CType(vUpdate, TModify).Execute Then Throw New Exception(vUpdate.MSG_Error)
+                If Not vUpdate.Execute Then Throw New Exception(vUpdate.MSG_Error)
 
             End With
             Return True
@@ -934,12 +934,12 @@ Public Class TCediInterfazMasiva
             End With
 
             With vUpdate
-                CType(vUpdate, TModify).Table = "Inv_Despacho_Encabezado"
+                vUpdate.Table = "Inv_Despacho_Encabezado"
 
                 .From(New TFrom("Inv_Despacho_Encabezado", True))
                 .From(vJoin)
 
-                If Not CType(vUpdate, TModify).Execute Then Throw New Exception(vUpdate.MSG_Error)
+                If Not vUpdate.Execute Then Throw New Exception(vUpdate.MSG_Error)
 
             End With
             Return True
@@ -1164,7 +1164,7 @@ Public Class TCediInterfazMasiva
             _ColsDespacho.SubPedido_Id = 1
             Dim vInsert As New TInsert(_Transaccion.Conexion)
             With vInsert
-                CType(vInsert, TModify).Table = "Inv_Despacho_Encabezado"
+                vInsert.Table = "Inv_Despacho_Encabezado"
                 .Into("Emp_Id", New TValue(_ColsDespacho.Emp_Id))
                 .Into("CEDI_Id", New TValue(_ColsDespacho.CEDI_Id))
                 .Into("Suc_Id", New TValue(_ColsDespacho.Suc_Id))
@@ -1205,7 +1205,7 @@ Public Class TCediInterfazMasiva
                 .Into("Desp_Usuario_Conteo", New TValue(_ColsDespacho.Usuario_Conteo))
             End With
 
-            If CType(vInsert, TModify).Execute Then
+            If vInsert.Execute Then
                 Return True
             Else
                 Save_Msg(Me, vInsert.MSG_Error, "Insert_Encabezado_Despacho")
@@ -1250,7 +1250,7 @@ Public Class TCediInterfazMasiva
                         ' One TInsert is reused for every row; Clear empties the previous
                         ' row's columns and values before the next ones are added.
                         .Clear()
-                        CType(vInsert, TModify).Table = "Inv_Despacho_Detalle"
+                        vInsert.Table = "Inv_Despacho_Detalle"
 
                         .Into("Emp_Id", New TValue(vRow.Item("Emp_Id")))
                         .Into("CEDI_Id", New TValue(vRow.Item("CEDI_Id")))
@@ -1278,7 +1278,7 @@ Public Class TCediInterfazMasiva
                         ' On failure the loop stops, but rows already inserted by earlier
                         ' passes stay. The message carries the failing SQL text after the
                         ' error.
-                        If Not CType(vInsert, TModify).Execute Then
+                        If Not vInsert.Execute Then
                             _MsgError = "Detalle " & vInsert.MSG_Error & vInsert.SQL
                             Return False
                         End If
@@ -1311,7 +1311,7 @@ Public Class TCediInterfazMasiva
                 ' start at 1.
                 vConsecutivo = vConsecutivo - 1
                 .Clear()
-                CType(vInsert, TModify).Table = "Inv_Despacho_Detalle"
+                vInsert.Table = "Inv_Despacho_Detalle"
 
                 .Into("Emp_Id", New TValue(_ColsDespacho.Emp_Id))
                 .Into("CEDI_Id", New TValue(_ColsDespacho.CEDI_Id))
@@ -1350,7 +1350,7 @@ Public Class TCediInterfazMasiva
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.filIsNull, New TValue(Nothing))
 
 
-                If CType(vInsert, TModify).Execute Then
+                If vInsert.Execute Then
                     .Clear()
                 Else
                     _MsgError = vInsert.MSG_Error
@@ -1376,13 +1376,13 @@ Public Class TCediInterfazMasiva
 
             Dim vDelete As New TDelete(_Transaccion.Conexion)
             With vDelete
-                CType(vDelete, TModify).Table = "Inv_Despacho_Detalle"
+                vDelete.Table = "Inv_Despacho_Detalle"
                 .Where(New TField("Emp_id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
                 .Where(New TField("Suc_id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
                 .Where(New TField("Cedi_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.CEDI_Id))
                 .Where(New TField("Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
 
-                If Not CType(vDelete, TModify).Execute Then
+                If Not vDelete.Execute Then
                     _MsgError = vDelete.MSG_Error
                     Return False
                 End If
