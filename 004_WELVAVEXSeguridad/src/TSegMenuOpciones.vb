@@ -74,9 +74,9 @@ Namespace WELVAVEX.Seguridad
                 Update.Table = "Seg_Menu_Opciones"
                 Update.SetValue("Opcion_Validar", New TValue(_Cols.Validar))
                 Update.SetValue("Opcion_Fec_Actualizacion", New TValue(Now))
-                Update.Where(New TField("Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Update.Where(New TField("Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Update.Where(New TField("Opcion_Id"), Nothing, New TValue(_Cols.Opcion_Id))
+                Update.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Update.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Update.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
                 If Update.Execute Then
                     Return True
                 Else
@@ -99,9 +99,9 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim Delete As New TDelete(_Transaccion.Conexion)
                 Delete.Table = "Seg_Menu_Opciones"
-                Delete.Where(New TField("Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Delete.Where(New TField("Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Delete.Where(New TField("Opcion_Id"), Nothing, New TValue(_Cols.Opcion_Id))
+                Delete.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Delete.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Delete.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
                 If Delete.Execute Then
                     Return True
                 Else
@@ -132,9 +132,9 @@ Namespace WELVAVEX.Seguridad
                 Comando.Selected(New TField("A", "Opcion_Imagen"))
                 Comando.Selected(New TField("A", "Opcion_Validar"))
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Comando.Where(New TField("A", "Opcion_Id"), Nothing, New TValue(_Cols.Opcion_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Comando.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -186,13 +186,13 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
                 Comando.From(New TFrom("Seg_Menu_Opciones_x_Usuario", "B", True))
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(Param.Modulo))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(Param.Menu))
-                Comando.Where(New TField("B", "Usuario_Id"), Nothing, New TValue(Param.Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Modulo))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(Param.Menu))
+                Comando.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-                Comando.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Comando.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
-                Comando.Where(New TField("B", "Opcion_Id"), Nothing, New TField("A", "Opcion_Id"))
+                Comando.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Comando.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                Comando.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TField("A", "Opcion_Id"))
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
 
@@ -237,13 +237,13 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
                 Comando.From(New TFrom("Seg_Menu_Opciones_x_Usuario", "B", True))
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(Param.Modulo))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(Param.Menu))
-                Comando.Where(New TField("B", "Usuario_Id"), Nothing, New TValue(Param.Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Modulo))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(Param.Menu))
+                Comando.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-                Comando.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Comando.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
-                Comando.Where(New TField("B", "Opcion_Id"), Nothing, New TField("A", "Opcion_Id"))
+                Comando.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Comando.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                Comando.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TField("A", "Opcion_Id"))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -291,8 +291,8 @@ Namespace WELVAVEX.Seguridad
 
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(Param.Modulo))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(Param.Menu))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Modulo))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(Param.Menu))
 
 
                 'Ejecuta el script de Busqueda
@@ -332,10 +332,10 @@ Namespace WELVAVEX.Seguridad
                 Dim Case1 As New TCase(New TIsNull(New TField("C", "Rol_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
                 Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Rol", "C", True)
-                wJoin.Where(New TField("C", "Rol_Id"), Nothing, New TValue(pRol_Id))
-                wJoin.Where(New TField("C", "Modulo_Id"), Nothing, New TField("B", "Modulo_Id"))
-                wJoin.Where(New TField("C", "Menu_Id"), Nothing, New TField("B", "Menu_Id"))
-                wJoin.Where(New TField("C", "Opcion_Id"), Nothing, New TField("B", "Opcion_Id"))
+                wJoin.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                wJoin.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+                wJoin.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
+                wJoin.Where(New TField("C", "Opcion_Id"), OperadoresFiltros.Igual, New TField("B", "Opcion_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -351,16 +351,16 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones", "B", True))
                 Comando.From(wJoin)
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModulo_Id))
-                Comando.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Comando.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
-                Comando.Where(New TField("R", "Rol_Id"), Nothing, New TValue(pRol_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                Comando.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Comando.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                Comando.Where(New TField("R", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 ' Candidate options come from the parent's grants, not the role's own, so a role
                 ' is only offered what its parent has.
-                Comando.Where(New TField("D", "Rol_Id"), Nothing, New TField("R", "Rol_Padre"))
-                Comando.Where(New TField("D", "Modulo_Id"), Nothing, New TField("B", "Modulo_Id"))
-                Comando.Where(New TField("D", "Menu_Id"), Nothing, New TField("B", "Menu_Id"))
-                Comando.Where(New TField("D", "Opcion_Id"), Nothing, New TField("B", "Opcion_Id"))
+                Comando.Where(New TField("D", "Rol_Id"), OperadoresFiltros.Igual, New TField("R", "Rol_Padre"))
+                Comando.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+                Comando.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
+                Comando.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("B", "Opcion_Id"))
                 Comando.OrdenBy("A", "Menu_Padre")
                 Comando.OrdenBy("A", "Menu_Orden")
 
@@ -382,9 +382,9 @@ Namespace WELVAVEX.Seguridad
         Public Function List_ConPermisos_x_Rol(ByVal pModulo_Id As Integer, ByVal pMenu_Id As Integer, ByVal pUsuarioID As Integer) As Boolean
             Try
                 Dim wJoin As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones_x_Usuario", "B", True)
-                wJoin.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                wJoin.Where(New TField("B", "Opcion_Id"), Nothing, New TField("A", "Opcion_Id"))
-                wJoin.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
+                wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                wJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TField("A", "Opcion_Id"))
+                wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -392,8 +392,8 @@ Namespace WELVAVEX.Seguridad
                 Comando.Selected(New TField("A", "Opcion_Nombre"))
                 Comando.Selected(New TField("A", "Opcion_Validar"))
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TField(pModulo_Id))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TField(pMenu_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TField(pModulo_Id))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TField(pMenu_Id))
 
                 If Comando.Open() Then
                     Clear()
@@ -419,8 +419,8 @@ Namespace WELVAVEX.Seguridad
                 ' This is a left join, so an option whose menu has no Seg_Menu row still appears,
                 ' with PadreID and Nombre null.
                 Dim Join As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu", "B", True)
-                Join.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Join.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
+                Join.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Join.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Modulo_Id", "ModuloID"))
@@ -434,8 +434,8 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones_Permiso_x_Rol", "A", True))
                 Comando.From(Join)
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModuloID))
-                Comando.Where(New TField("A", "Rol_Id"), Nothing, New TValue(pRolID))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloID))
+                Comando.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRolID))
 
                 If Comando.Open() Then
                     Clear()
@@ -462,21 +462,21 @@ Namespace WELVAVEX.Seguridad
             Try
                 ''Join con la tabla seg_usuario_x_rol
                 Dim wJoin As New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario_x_Rol", "B", True)
-                wJoin.Where(New TField("A", "Usuario_Id"), Nothing, New TField("B", "Usuario_Id"))
+                wJoin.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
                 ''Join con la tabla seg_Rol
                 Dim wJoin2 As New TJoin(TTipoJoin.InnerJoin, "Seg_Rol", "C", True)
-                wJoin2.Where(New TField("B", "Rol_Id"), Nothing, New TField("C", "Rol_Id"))
+                wJoin2.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("C", "Rol_Id"))
 
                 ''Join con la tabla seg_Menu_Opciones_x_Usuario
                 Dim wJoin3 As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
-                wJoin3.Where(New TField("B", "Usuario_Id"), Nothing, New TField("D", "Usuario_Id"))
+                wJoin3.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("D", "Usuario_Id"))
 
                 ''Join con la tabla seg_Menu_Opciones
                 Dim wJoin4 As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones", "E", True)
-                wJoin4.Where(New TField("D", "Modulo_Id"), Nothing, New TField("E", "Modulo_Id"))
-                wJoin4.Where(New TField("D", "Menu_Id"), Nothing, New TField("E", "Menu_Id"))
-                wJoin4.Where(New TField("D", "Opcion_Id"), Nothing, New TField("E", "Opcion_Id"))
+                wJoin4.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("E", "Modulo_Id"))
+                wJoin4.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("E", "Menu_Id"))
+                wJoin4.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("E", "Opcion_Id"))
 
                 Dim MiComando As New TQuery(_Transaccion.Conexion)
                 MiComando.Selected(New TField("A", "Usuario_id"))
@@ -489,9 +489,9 @@ Namespace WELVAVEX.Seguridad
                 MiComando.From(wJoin3)
                 MiComando.From(wJoin4)
 
-                MiComando.Where(New TField("D", "Modulo_Id"), Nothing, New TValue(pModulo_Id))
-                MiComando.Where(New TField("D", "Menu_Id"), Nothing, New TValue(pMenu_Id))
-                MiComando.Where(New TField("D", "Opcion_Id"), Nothing, New TValue(pOpcion_Id))
+                MiComando.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                MiComando.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenu_Id))
+                MiComando.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
 
 
                 If MiComando.Open() Then
@@ -521,10 +521,10 @@ Namespace WELVAVEX.Seguridad
                 Dim Case1 As New TCase(New TIsNull(New TField("D", "Usuario_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
                 Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
-                wJoin.Where(New TField("D", "Usuario_Id"), Nothing, New TValue(pUsuario_Id))
-                wJoin.Where(New TField("D", "Modulo_Id"), Nothing, New TField("C", "Modulo_Id"))
-                wJoin.Where(New TField("D", "Menu_Id"), Nothing, New TField("C", "Menu_Id"))
-                wJoin.Where(New TField("D", "Opcion_Id"), Nothing, New TField("C", "Opcion_Id"))
+                wJoin.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+                wJoin.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("C", "Modulo_Id"))
+                wJoin.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("C", "Menu_Id"))
+                wJoin.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("C", "Opcion_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -540,14 +540,14 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones", "C", True))
                 Comando.From(wJoin)
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModulo_Id))
-                Comando.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Comando.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
-                Comando.Where(New TField("C", "Modulo_Id"), Nothing, New TField("B", "Modulo_Id"))
-                Comando.Where(New TField("C", "Menu_Id"), Nothing, New TField("B", "Menu_Id"))
-                Comando.Where(New TField("C", "Opcion_Id"), Nothing, New TField("B", "Opcion_Id"))
-                Comando.Where(New TField("E", "Usuario_Id"), Nothing, New TValue(pUsuario_Id))
-                Comando.Where(New TField("B", "Rol_Id"), Nothing, New TField("E", "Rol_Id"))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                Comando.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Comando.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                Comando.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+                Comando.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
+                Comando.Where(New TField("C", "Opcion_Id"), OperadoresFiltros.Igual, New TField("B", "Opcion_Id"))
+                Comando.Where(New TField("E", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+                Comando.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("E", "Rol_Id"))
                 Comando.OrdenBy("A", "Menu_Padre")
                 Comando.OrdenBy("A", "Menu_Orden")
 
@@ -577,10 +577,10 @@ Namespace WELVAVEX.Seguridad
                 Dim Case1 As New TCase(New TIsNull(New TField("D", "Usuario_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
                 Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
-                wJoin.Where(New TField("D", "Usuario_Id"), Nothing, New TValue(pUsuario_Id))
-                wJoin.Where(New TField("D", "Modulo_Id"), Nothing, New TField("C", "Modulo_Id"))
-                wJoin.Where(New TField("D", "Menu_Id"), Nothing, New TField("C", "Menu_Id"))
-                wJoin.Where(New TField("D", "Opcion_Id"), Nothing, New TField("C", "Opcion_Id"))
+                wJoin.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+                wJoin.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("C", "Modulo_Id"))
+                wJoin.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("C", "Menu_Id"))
+                wJoin.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("C", "Opcion_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -595,13 +595,13 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(New TFrom("Seg_Menu_Opciones", "C", True))
                 Comando.From(wJoin)
 
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModulo_Id))
-                Comando.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                Comando.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
-                Comando.Where(New TField("B", "Rol_Id"), Nothing, New TValue(pRol_Id))
-                Comando.Where(New TField("C", "Modulo_Id"), Nothing, New TField("B", "Modulo_Id"))
-                Comando.Where(New TField("C", "Menu_Id"), Nothing, New TField("B", "Menu_Id"))
-                Comando.Where(New TField("C", "Opcion_Id"), Nothing, New TField("B", "Opcion_Id"))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                Comando.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                Comando.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
+                Comando.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                Comando.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+                Comando.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
+                Comando.Where(New TField("C", "Opcion_Id"), OperadoresFiltros.Igual, New TField("B", "Opcion_Id"))
 
                 Comando.OrdenBy("A", "Menu_Padre")
                 Comando.OrdenBy("A", "Menu_Orden")
@@ -757,10 +757,10 @@ Namespace WELVAVEX.Seguridad
                     SqlU.Selected(New TField("A", "Rol_Id"))
                     SqlU.Selected(New TField("A", "Usuario_Id"))
                     SqlU.Selected(New TField("A", "MxU_Fec_Actualizacion"))
-                    SqlU.Where(New TField("A", "Rol_Id"), Nothing, New TValue(CInt(strRolID)))
+                    SqlU.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(CInt(strRolID)))
                     'recorre las opciones del Menu
                     For Each drMenu As DataRow In pDatos.Rows
-                        SqlU.WhereOR(New TField("A", "Menu_Id"), Nothing, New TValue(CInt(drMenu("Menu_Id"))))
+                        SqlU.WhereOR(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(CInt(drMenu("Menu_Id"))))
                     Next
                     If SqlU.Open Then
                         If SqlU.Data.Rows.Count > 0 Then
@@ -776,7 +776,7 @@ Namespace WELVAVEX.Seguridad
                         ' Only Rol_Id filters this delete, so every Seg_Menu_x_Usuario row of the
                         ' role is removed, in every module. Only the rows written back below
                         ' return.
-                        DltSeg_Menu_x_Usuario.Where(New TField("Rol_Id"), Nothing, New TValue(strRolID))
+                        DltSeg_Menu_x_Usuario.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(strRolID))
                         If Not DltSeg_Menu_x_Usuario.Execute() Then
                             DltSeg_Menu_x_Usuario.Clear()
                             Throw New Exception("Se produjo un error Eliminando la informacion de la tabla Seg_Menu_x_Usuario.")
@@ -789,8 +789,8 @@ Namespace WELVAVEX.Seguridad
                             ' replaced by exactly the menus in pDatos.
                             Dim DltSeg_Menu_x_Rol As New TDelete(_Transaccion.Conexion)
                             DltSeg_Menu_x_Rol.Table = "Seg_Menu_x_Rol"
-                            DltSeg_Menu_x_Rol.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloID))
-                            DltSeg_Menu_x_Rol.Where(New TField("Rol_Id"), Nothing, New TValue(CInt(strRolID)))
+                            DltSeg_Menu_x_Rol.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloID))
+                            DltSeg_Menu_x_Rol.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(CInt(strRolID)))
                             If Not DltSeg_Menu_x_Rol.Execute() Then
                                 DltSeg_Menu_x_Rol.Clear()
                                 Throw New Exception("Se produjo un error Eliminando la informacion de la tabla Seg_Menu_x_Rol.")
@@ -823,16 +823,16 @@ Namespace WELVAVEX.Seguridad
                             SqlRolesHijos.Selected(New TField("A", "Menu_Id"))
                             SqlRolesHijos.Selected(New TField("A", "Rol_Id"))
                             SqlRolesHijos.Selected(New TField("A", "MxR_Fec_Actualizacion"))
-                            SqlRolesHijos.Where(New TField("A", "Rol_Id"), Nothing, New TValue(CInt(strRolID)))
+                            SqlRolesHijos.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(CInt(strRolID)))
                             For Each drMenuHijo As DataRow In pDatos.Rows
-                                SqlRolesHijos.WhereOR(New TField("A", "Menu_Id"), Nothing, New TValue(CInt(drMenuHijo("Menu_Id"))))
+                                SqlRolesHijos.WhereOR(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(CInt(drMenuHijo("Menu_Id"))))
                             Next
                             If SqlRolesHijos.Open Then
                                 If SqlRolesHijos.Data.Rows.Count > 0 Then
                                     Dim DltSeg_Menu_x_Rol As New TDelete(_Transaccion.Conexion)
                                     DltSeg_Menu_x_Rol.Table = "Seg_Menu_x_Rol"
-                                    DltSeg_Menu_x_Rol.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloID))
-                                    DltSeg_Menu_x_Rol.Where(New TField("Rol_Id"), Nothing, New TValue(CInt(strRolID)))
+                                    DltSeg_Menu_x_Rol.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloID))
+                                    DltSeg_Menu_x_Rol.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(CInt(strRolID)))
                                     If Not DltSeg_Menu_x_Rol.Execute() Then
                                         DltSeg_Menu_x_Rol.Clear()
                                         Throw New Exception("Se produjo un error Eliminando la informacion de la tabla Seg_Menu_x_Rol.")
@@ -874,7 +874,7 @@ Namespace WELVAVEX.Seguridad
                             Dim pOpUser As New TQuery(_Transaccion.Conexion)
                             pOpUser.Selected(New TField("A", "Usuario_Id"))
                             pOpUser.From(New TFrom("Seg_Usuario", "A", True))
-                            pOpUser.Where(New TField("A", "Rol_Id"), Nothing, New TValue(strRolID))
+                            pOpUser.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(strRolID))
 
                             If pOpUser.Open Then
                                 Dim dtSubUser As DataTable = pOpUser.Data
@@ -1014,8 +1014,8 @@ Namespace WELVAVEX.Seguridad
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
                 Comando.From(New TFrom("Seg_Menu", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Nombre"), Nothing, New TValue(_Cols.Menu_Nombre))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Nombre))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -1041,9 +1041,9 @@ Namespace WELVAVEX.Seguridad
                 Comando.Selected(New TField("A", "Opcion_Validar"))
 
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Comando.Where(New TField("A", "Opcion_Nombre"), Nothing, New TValue(_Cols.Nombre))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Comando.Where(New TField("A", "Opcion_Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Nombre))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -1080,8 +1080,8 @@ Namespace WELVAVEX.Seguridad
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
                 Comando.From(New TFrom("Seg_Menu", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Nombre"), Nothing, New TValue(_Cols.Menu_Nombre))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Nombre))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -1102,9 +1102,9 @@ Namespace WELVAVEX.Seguridad
                 Comando.Selected(New TField("A", "Opcion_Validar"))
 
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Comando.Where(New TField("A", "Opcion_Id"), Nothing, New TValue(_Cols.Opcion_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Comando.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -1149,9 +1149,9 @@ Namespace WELVAVEX.Seguridad
                 Comando.Selected(New TField("A", "Opcion_Validar"))
 
                 Comando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-                Comando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
-                Comando.Where(New TField("A", "Opcion_Nombre"), Nothing, New TValue(_Cols.Nombre))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+                Comando.Where(New TField("A", "Opcion_Nombre"), OperadoresFiltros.Igual, New TValue(_Cols.Nombre))
 
                 'Ejecuta el script de Busqueda
                 If Comando.Open() Then
@@ -1188,8 +1188,8 @@ Namespace WELVAVEX.Seguridad
         Public Function ListaOpcionesValidar() As Boolean
             Try
                 Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones", "B", True)
-                wJoin.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                wJoin.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
+                wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -1203,7 +1203,7 @@ Namespace WELVAVEX.Seguridad
 
                 Comando.From(New TFrom("Seg_Menu", "A", True))
                 Comando.From(wJoin)
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
                 Comando.OrdenBy("A", "Menu_Padre")
                 Comando.OrdenBy("A", "Menu_Orden")
 
@@ -1227,8 +1227,8 @@ Namespace WELVAVEX.Seguridad
                 ' without options (null Opcion_Id) are therefore dropped too, and this left join
                 ' yields only matched rows.
                 Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones", "B", True)
-                wJoin.Where(New TField("B", "Modulo_Id"), Nothing, New TField("A", "Modulo_Id"))
-                wJoin.Where(New TField("B", "Menu_Id"), Nothing, New TField("A", "Menu_Id"))
+                wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
+                wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
                 Dim Comando As New TQuery(_Transaccion.Conexion)
                 Comando.Selected(New TField("A", "Menu_Id"))
@@ -1242,7 +1242,7 @@ Namespace WELVAVEX.Seguridad
 
                 Comando.From(New TFrom("Seg_Menu", "A", True))
                 Comando.From(wJoin)
-                Comando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
+                Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
                 'Muestra todo, para Acceso no puede haber opcion 0
                 Comando.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.mayorQue, New TValue(0))
 
@@ -1318,8 +1318,8 @@ Namespace WELVAVEX.Seguridad
             Dim MiComando As New TQuery(_Transaccion.Conexion)
             MiComando.Selected(New TMax(New TField("A", "Opcion_Id"), "Maximo"))
             MiComando.From(New TFrom("Seg_Menu_Opciones", "A", True))
-            MiComando.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(_Cols.Modulo_Id))
-            MiComando.Where(New TField("A", "Menu_Id"), Nothing, New TValue(_Cols.Menu_Id))
+            MiComando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            MiComando.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
 
             If MiComando.Open() Then
                 If IsDBNull(MiComando.Data.Rows(0)("Maximo")) Then
@@ -1340,8 +1340,8 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim DeleteC As New TDelete(_Transaccion.Conexion)
                 DeleteC.Table = "Seg_Menu_Opciones_x_Usuario"
-                DeleteC.Where(New TField("Modulo_Id"), Nothing, New TValue(pDatos.Rows(0)("Modulo_Id")))
-                DeleteC.Where(New TField("Usuario_Id"), Nothing, New TValue(pDatos.Rows(0)("Usuario_Id")))
+                DeleteC.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pDatos.Rows(0)("Modulo_Id")))
+                DeleteC.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pDatos.Rows(0)("Usuario_Id")))
 
                 If DeleteC.Execute() Then
                     Return True
@@ -1362,8 +1362,8 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim DeleteC As New TDelete(_Transaccion.Conexion)
                 DeleteC.Table = "Seg_Menu_Opciones_x_Usuario"
-                DeleteC.Where(New TField("Modulo_Id"), Nothing, New TValue(pModulo_Id))
-                DeleteC.Where(New TField("Usuario_Id"), Nothing, New TValue(pUsuario_Id))
+                DeleteC.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+                DeleteC.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
 
                 If DeleteC.Execute() Then
                     Return True
@@ -1417,8 +1417,8 @@ Namespace WELVAVEX.Seguridad
                     sqlPermisoAnterior.Selected(New TField("A", "Menu_Id"))
                     sqlPermisoAnterior.Selected(New TField("A", "Opcion_Id"))
                     sqlPermisoAnterior.From(New TFrom("Seg_Menu_Opciones_x_Rol", "A", True))
-                    sqlPermisoAnterior.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModuloId))
-                    sqlPermisoAnterior.Where(New TField("A", "Rol_Id"), Nothing, New TValue(pRol_Id))
+                    sqlPermisoAnterior.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                    sqlPermisoAnterior.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                     If sqlPermisoAnterior.Open Then
                         If sqlPermisoAnterior.RowCount > 0 Then
                             For Each drBorrado In sqlPermisoAnterior.Data.Rows
@@ -1432,10 +1432,10 @@ Namespace WELVAVEX.Seguridad
                                 If blnBorrar Then
                                     Dim DeleteC As New TDelete(_Transaccion.Conexion)
                                     DeleteC.Table = "Seg_Menu_Opciones_x_Rol"
-                                    DeleteC.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloId))
-                                    DeleteC.Where(New TField("Rol_Id"), Nothing, New TValue(pRol_Id))
-                                    DeleteC.Where(New TField("Menu_Id"), Nothing, New TValue(drBorrado("Menu_Id")))
-                                    DeleteC.Where(New TField("Opcion_Id"), Nothing, New TValue(drBorrado("Opcion_Id")))
+                                    DeleteC.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                                    DeleteC.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                                    DeleteC.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(drBorrado("Menu_Id")))
+                                    DeleteC.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(drBorrado("Opcion_Id")))
 
                                     If Not DeleteC.Execute() Then
                                         _MsgError = DeleteC.MSG_Error
@@ -1479,9 +1479,9 @@ Namespace WELVAVEX.Seguridad
                 sqlPermisoAnterior.Selected(New TField("A", "Usuario_Id"))
                 sqlPermisoAnterior.From(New TFrom("Seg_Menu_Opciones_x_Usuario", "A", True))
                 sqlPermisoAnterior.From(New TFrom("Seg_Usuario", "B", True))
-                sqlPermisoAnterior.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModuloId))
-                sqlPermisoAnterior.Where(New TField("B", "Rol_Id"), Nothing, New TValue(pRol_Id))
-                sqlPermisoAnterior.Where(New TField("A", "Usuario_Id"), Nothing, New TField("B", "Usuario_Id"))
+                sqlPermisoAnterior.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                sqlPermisoAnterior.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
+                sqlPermisoAnterior.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
 
                 If sqlPermisoAnterior.Open Then
@@ -1496,10 +1496,10 @@ Namespace WELVAVEX.Seguridad
                             If blnBorrar Then
                                 Dim DeleteC As New TDelete(_Transaccion.Conexion)
                                 DeleteC.Table = "Seg_Menu_Opciones_x_Usuario"
-                                DeleteC.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloId))
-                                DeleteC.Where(New TField("Usuario_Id"), Nothing, New TValue(drBorrado("Usuario_Id")))
-                                DeleteC.Where(New TField("Menu_Id"), Nothing, New TValue(drBorrado("Menu_Id")))
-                                DeleteC.Where(New TField("Opcion_Id"), Nothing, New TValue(drBorrado("Opcion_Id")))
+                                DeleteC.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                                DeleteC.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(drBorrado("Usuario_Id")))
+                                DeleteC.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(drBorrado("Menu_Id")))
+                                DeleteC.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(drBorrado("Opcion_Id")))
 
                                 If Not DeleteC.Execute() Then
                                     Return False
@@ -1536,8 +1536,8 @@ Namespace WELVAVEX.Seguridad
                     'borra las opciones personalizadas de la tabla Seg_Menu_Opciones_x_Rol del rol.
                     Dim DeleteC As New TDelete(_Transaccion.Conexion)
                     DeleteC.Table = "Seg_Menu_Opciones_x_Rol"
-                    DeleteC.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloId))
-                    DeleteC.Where(New TField("Rol_Id"), Nothing, New TValue(pRol_Id))
+                    DeleteC.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                    DeleteC.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                     If Not DeleteC.Execute() Then
                         _MsgError = DeleteC.MSG_Error
                         Return False
@@ -1564,7 +1564,7 @@ Namespace WELVAVEX.Seguridad
             Dim sqlRolesHijos As New TQuery(_Transaccion.Conexion)
             sqlRolesHijos.Selected(New TField("A", "Rol_Id"))
             sqlRolesHijos.From(New TFrom("Seg_Rol", "A", True))
-            sqlRolesHijos.Where(New TField("A", "Rol_Padre"), Nothing, New TValue(pRol_Padre))
+            sqlRolesHijos.Where(New TField("A", "Rol_Padre"), OperadoresFiltros.Igual, New TValue(pRol_Padre))
 
             If sqlRolesHijos.Open Then
                 If sqlRolesHijos.RowCount > 0 Then
@@ -1732,8 +1732,8 @@ Namespace WELVAVEX.Seguridad
                 DltSeg_Menu_Opciones_x_Rol.Table = "Seg_Menu_Opciones_x_Rol"
                 ' The delete comes first so the inserts below do not meet the role's previous rows
                 ' for the module.
-                DltSeg_Menu_Opciones_x_Rol.Where(New TField("Modulo_Id"), Nothing, New TValue(pModuloID))
-                DltSeg_Menu_Opciones_x_Rol.Where(New TField("Rol_Id"), Nothing, New TValue(pRolID))
+                DltSeg_Menu_Opciones_x_Rol.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloID))
+                DltSeg_Menu_Opciones_x_Rol.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(pRolID))
                 If Not DltSeg_Menu_Opciones_x_Rol.Execute() Then
                     Throw New Exception("Se produjo un error eliminando la informacion de la tabla Seg_Menu_Opciones_x_Rol.")
                 End If
@@ -1745,8 +1745,8 @@ Namespace WELVAVEX.Seguridad
                 SqlSelSeg_Menu_x_Rol.Selected(New TField("A", "Rol_Id"))
                 SqlSelSeg_Menu_x_Rol.Selected(New TField("A", "MxR_Fec_Actualizacion"))
                 SqlSelSeg_Menu_x_Rol.From(New TFrom("Seg_Menu_x_Rol", "A", True))
-                SqlSelSeg_Menu_x_Rol.Where(New TField("A", "Rol_Id"), Nothing, New TValue(pRolID))
-                SqlSelSeg_Menu_x_Rol.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(pModuloID))
+                SqlSelSeg_Menu_x_Rol.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRolID))
+                SqlSelSeg_Menu_x_Rol.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloID))
                 Dim ConsecutivosMenu As DataTable
                 If SqlSelSeg_Menu_x_Rol.Open Then
                     If SqlSelSeg_Menu_x_Rol.Data.Rows.Count > 0 Then
@@ -1759,8 +1759,8 @@ Namespace WELVAVEX.Seguridad
                             SqlSelSeg_Menu_Opciones.Selected(New TField("A", "Menu_Id"))
                             SqlSelSeg_Menu_Opciones.Selected(New TField("A", "Opcion_Id"))
                             SqlSelSeg_Menu_Opciones.From(New TFrom("Seg_Menu_Opciones", "A", True))
-                            SqlSelSeg_Menu_Opciones.Where(New TField("A", "Menu_Id"), Nothing, New TValue(CInt(dr("Menu_Id"))))
-                            SqlSelSeg_Menu_Opciones.Where(New TField("A", "Modulo_Id"), Nothing, New TValue(CInt(dr("Modulo_Id"))))
+                            SqlSelSeg_Menu_Opciones.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(CInt(dr("Menu_Id"))))
+                            SqlSelSeg_Menu_Opciones.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(CInt(dr("Modulo_Id"))))
                             If SqlSelSeg_Menu_Opciones.Open Then
                                 If SqlSelSeg_Menu_Opciones.Data.Rows.Count > 0 Then
                                     Dim ConsecutivosMenuOpciones As New DataTable
