@@ -34,11 +34,11 @@ Public Class TRepFact_EquivalenciaMedidas
         '               donde Factor = Factor*Umedida
 
         Select Case _Param.TipoMedida
-            Case 3
+            Case eTipoMedida.Peso
                 ' The weight per item is scaled by _Param.Factor here, once. This keeps Factor
                 ' out of the summed expression, as the note above explains.
                 ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Peso_Empaque"), OperacionExp.Multiplicacion, New TValue(_Param.Factor))
-            Case 4
+            Case eTipoMedida.Volumen
                 ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Cubicaje_Producto"), OperacionExp.Multiplicacion, New TValue(_Param.Factor))
             Case Else
                 ExpresionSustitucion = New TExpOperation(New TValue(1), OperacionExp.Multiplicacion, New TValue(1))

@@ -20,9 +20,9 @@ Public Class TRepInv_EquivalenciaMedidas
         ' Factor is the divisor for weight and volume, so it must be nonzero. For example, a
         ' package weight of 2 with Factor 1000 and stock 500 gives 2 / 1000 * 500 = 1.
         Select Case _Param.TipoMedida
-            Case 3 'peso
+            Case eTipoMedida.Peso 'peso
                 mFactor = New TExpOperation(New TField("A", "Articulo_Peso_Empaque"), OperacionExp.div, New TValue(_Param.Factor))
-            Case 4 'Volumen
+            Case eTipoMedida.Volumen 'Volumen
                 mFactor = New TExpOperation(New TField("A", "Articulo_Cubicaje_Producto"), OperacionExp.div, New TValue(_Param.Factor))
             Case Else
                 ' For any other measure type the factor is 1 * 1, so Equivalencia equals the
@@ -94,15 +94,15 @@ Public Class TRepInv_EquivalenciaMedidas
 
             ' For weight or volume with a chosen unit, only items whose weight or volume unit
             ' matches are kept. The unit columns then come from that unit.
-            If _Param.UnidadMedida <> 0 Then
+            If _Param.UnidadMedida <> eUnidadMedida.Ninguna Then
                 Select Case _Param.TipoMedida
-                    Case 1
+                    Case eTipoMedida.Factura
 
-                    Case 2, 5
-                    Case 3 'PESO
+                    Case eTipoMedida.Inventario, eTipoMedida.Ventas
+                    Case eTipoMedida.Peso 'PESO
                         .Where(New TField("A", "Unidad_Id_Peso"), OperadoresFiltros.Igual, New TValue(_Param.UnidadMedida))
                         mCampoUnidadMedida = "Unidad_Id_Peso"
-                    Case 4 'VOLUMEN
+                    Case eTipoMedida.Volumen 'VOLUMEN
                         .Where(New TField("A", "Unidad_Id_Volumen"), OperadoresFiltros.Igual, New TValue(_Param.UnidadMedida))
                         mCampoUnidadMedida = "Unidad_Id_Volumen"
                     Case 6
