@@ -1,4 +1,4 @@
-Imports Tablas = WELVAVEX.AccesoDatos
+Imports AccesoDatos = WELVAVEX.AccesoDatos
 
 Public Class TRepFact_CF_Acciones_Otorgadas
     Inherits WELVAVEX.Reportes.TReporteBase
@@ -11,45 +11,45 @@ Public Class TRepFact_CF_Acciones_Otorgadas
 
         With _Query
 
-            Dim _CaseTarjetas As New Tablas.TCase(New Tablas.TField("T", "CF_Tarjeta_Nombre"), New Tablas.TField("T", "CF_Tarjeta_Nombre"), "CF_Tarjeta_Nombre")
+            Dim _CaseTarjetas As New AccesoDatos.TCase(New AccesoDatos.TField("T", "CF_Tarjeta_Nombre"), New AccesoDatos.TField("T", "CF_Tarjeta_Nombre"), "CF_Tarjeta_Nombre")
 
-            _CaseTarjetas.AddWhen(New Tablas.TValue(""), New Tablas.TValue("SIN ASIGNAR"))
+            _CaseTarjetas.AddWhen(New AccesoDatos.TValue(""), New AccesoDatos.TValue("SIN ASIGNAR"))
 
-            .Selected(New Tablas.TField("E", "Emp_Id"))
-            .Selected(New Tablas.TField("E", "Emp_Nombre"))
-            .Selected(New Tablas.TField("C", "CF_Id"))
-            .Selected(New Tablas.TConcat("C", "CF_Id", "C", "CF_Nombre", "CF_Nombre", " - "))
+            .Selected(New AccesoDatos.TField("E", "Emp_Id"))
+            .Selected(New AccesoDatos.TField("E", "Emp_Nombre"))
+            .Selected(New AccesoDatos.TField("C", "CF_Id"))
+            .Selected(New AccesoDatos.TConcat("C", "CF_Id", "C", "CF_Nombre", "CF_Nombre", " - "))
 
-            .Selected(New Tablas.TField("F", "Sorteo_Id", "CF_Sorteo_Id"))
-            .Selected(New Tablas.TConcat("F", "Sorteo_Id", "F", "Sorteo_Nombre", "CF_Sorteo_Nombre", " - "))
-            .Selected(New Tablas.TField("T", "CF_Tarjeta_Id"))
+            .Selected(New AccesoDatos.TField("F", "Sorteo_Id", "CF_Sorteo_Id"))
+            .Selected(New AccesoDatos.TConcat("F", "Sorteo_Id", "F", "Sorteo_Nombre", "CF_Sorteo_Nombre", " - "))
+            .Selected(New AccesoDatos.TField("T", "CF_Tarjeta_Id"))
             .Selected(_CaseTarjetas)
-            .Selected(New Tablas.TField("D", "Detalle_Accion"))
+            .Selected(New AccesoDatos.TField("D", "Detalle_Accion"))
 
-            .From(New Tablas.TFrom("Empresa", "E", True))
-            .From(New Tablas.TFrom("Cliente_Frecuente", "C", True))
-            .From(New Tablas.TFrom("Cliente_Frecuente_Sorteo", "F", True))
-            .From(New Tablas.TFrom("Cliente_Frecuente_Sorteo_Detalle", "D", True))
-            .From(New Tablas.TFrom("Cliente_Frecuente_Tarjeta", "T", True))
+            .From(New AccesoDatos.TFrom("Empresa", "E", True))
+            .From(New AccesoDatos.TFrom("Cliente_Frecuente", "C", True))
+            .From(New AccesoDatos.TFrom("Cliente_Frecuente_Sorteo", "F", True))
+            .From(New AccesoDatos.TFrom("Cliente_Frecuente_Sorteo_Detalle", "D", True))
+            .From(New AccesoDatos.TFrom("Cliente_Frecuente_Tarjeta", "T", True))
 
-            .Where(New Tablas.TField("E", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
 
-            .Where(New Tablas.TField("C", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("E", "Emp_Id"))
-            .Where(New Tablas.TField("C", "CF_Id"), Tablas.OperadoresFiltros._In, New Tablas.TConjunto(_Param.CF))
+            .Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("E", "Emp_Id"))
+            .Where(New AccesoDatos.TField("C", "CF_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.CF))
 
-            .Where(New Tablas.TField("F", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("C", "Emp_Id"))
-            .Where(New Tablas.TField("F", "CF_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("C", "CF_Id"))
-            .Where(New Tablas.TField("F", "Sorteo_Id"), Tablas.OperadoresFiltros._In, New Tablas.TConjunto(_Param.CF_Sorteos))
+            .Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Emp_Id"))
+            .Where(New AccesoDatos.TField("F", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "CF_Id"))
+            .Where(New AccesoDatos.TField("F", "Sorteo_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.CF_Sorteos))
 
-            .Where(New Tablas.TField("D", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("F", "Emp_Id"))
-            .Where(New Tablas.TField("D", "CF_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("F", "CF_Id"))
-            .Where(New Tablas.TField("D", "Sorteo_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("F", "Sorteo_Id"))
-            .Where(New Tablas.TField("D", "CF_Tarjeta_Id"), Tablas.OperadoresFiltros._Mayor, New Tablas.TValue(""))
-            .Where(New Tablas.TField("D", "Detalle_Accion"), Tablas.OperadoresFiltros._Distinto, New Tablas.TValue(0))
+            .Where(New AccesoDatos.TField("D", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "Emp_Id"))
+            .Where(New AccesoDatos.TField("D", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "CF_Id"))
+            .Where(New AccesoDatos.TField("D", "Sorteo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "Sorteo_Id"))
+            .Where(New AccesoDatos.TField("D", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros._Mayor, New AccesoDatos.TValue(""))
+            .Where(New AccesoDatos.TField("D", "Detalle_Accion"), AccesoDatos.OperadoresFiltros._Distinto, New AccesoDatos.TValue(0))
 
-            .Where(New Tablas.TField("T", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("D", "Emp_Id"))
-            .Where(New Tablas.TField("T", "CF_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("D", "CF_Id"))
-            .Where(New Tablas.TField("T", "CF_Tarjeta_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("D", "CF_Tarjeta_Id"))
+            .Where(New AccesoDatos.TField("T", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "Emp_Id"))
+            .Where(New AccesoDatos.TField("T", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "CF_Id"))
+            .Where(New AccesoDatos.TField("T", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "CF_Tarjeta_Id"))
 
         End With
 

@@ -1,4 +1,4 @@
-Imports Tablas = WELVAVEX.AccesoDatos
+Imports AccesoDatos = WELVAVEX.AccesoDatos
 
 Public Class TRepFact_CierreXCaja
     Inherits WELVAVEX.Reportes.TReporteBase
@@ -14,11 +14,11 @@ Public Class TRepFact_CierreXCaja
         _Store_Procedure.Clear()
         _Store_Procedure.SpName = "Rep_Caja_Cierre_x_Cierre"
         _Store_Procedure.ResultData = True
-        _Store_Procedure.Param(New Tablas.TValue(_Param.Empresa), Tablas.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New Tablas.TConjuntoString(_Param.Sucursales), Tablas.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New Tablas.TValue(_Param.Fecha_Inicio), Tablas.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New Tablas.TValue(_Param.Fecha_Fin), Tablas.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New Tablas.TValue("CAJA"), Tablas.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Empresa), AccesoDatos.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TConjuntoString(_Param.Sucursales), AccesoDatos.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Inicio), AccesoDatos.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Fin), AccesoDatos.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TValue("CAJA"), AccesoDatos.TTipoParamSP._Entrada)
 
     End Sub
 

@@ -1,4 +1,4 @@
-Imports Tablas = WELVAVEX.AccesoDatos
+Imports AccesoDatos = WELVAVEX.AccesoDatos
 
 Public Class TRepFact_ClientesPuntos
     Inherits WELVAVEX.Reportes.TReporteBase
@@ -9,36 +9,36 @@ Public Class TRepFact_ClientesPuntos
 
         ' This is the current balance, earned minus redeemed. For example, 150 earned and 40
         ' redeemed gives 110.
-        Dim _DifPuntos As New Tablas.TExpOperation(New Tablas.TField("C", "Cliente_Punto_Gl_Ganado"), Tablas.OperacionExp._menos, New Tablas.TField("C", "Cliente_Punto_Gl_Canjeado"))
+        Dim _DifPuntos As New AccesoDatos.TExpOperation(New AccesoDatos.TField("C", "Cliente_Punto_Gl_Ganado"), AccesoDatos.OperacionExp._menos, New AccesoDatos.TField("C", "Cliente_Punto_Gl_Canjeado"))
 
         With _Query
-            .Selected(New Tablas.TField("C", "Tipo_id", "Tipo_id"))
-            .Selected(New Tablas.TField("T", "Tipo_Nombre", "Tipo_Nombre"))
-            .Selected(New Tablas.TField("C", "Cliente_Id", "Cliente_Id"))
-            .Selected(New Tablas.TField("C", "Cliente_Nombre", "Cliente_Nombre"))
-            .Selected(New Tablas.TField("C", "Cliente_Punto_Gl_Canjeado", "Cliente_Punto_Gl_Canjeado"))
-            .Selected(New Tablas.TField("C", "Cliente_Punto_Gl_Ganado", "Cliente_Punto_Gl_Ganado"))
+            .Selected(New AccesoDatos.TField("C", "Tipo_id", "Tipo_id"))
+            .Selected(New AccesoDatos.TField("T", "Tipo_Nombre", "Tipo_Nombre"))
+            .Selected(New AccesoDatos.TField("C", "Cliente_Id", "Cliente_Id"))
+            .Selected(New AccesoDatos.TField("C", "Cliente_Nombre", "Cliente_Nombre"))
+            .Selected(New AccesoDatos.TField("C", "Cliente_Punto_Gl_Canjeado", "Cliente_Punto_Gl_Canjeado"))
+            .Selected(New AccesoDatos.TField("C", "Cliente_Punto_Gl_Ganado", "Cliente_Punto_Gl_Ganado"))
 
-            .From(New Tablas.TFrom("Tipo_Cliente", "T", True))
-            .From(New Tablas.TFrom("Cliente", "C", True))
+            .From(New AccesoDatos.TFrom("Tipo_Cliente", "T", True))
+            .From(New AccesoDatos.TFrom("Cliente", "C", True))
 
-            .Where(New Tablas.TField("C", "Emp_id"), Tablas.OperadoresFiltros._Igual, New Tablas.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("C", "Emp_id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
             ' Customer ids are bounded inclusively by Valor_Minimo and Valor_Maximo, which are
             ' passed as text.
-            .Where(New Tablas.TField("C", "Cliente_ID"), Tablas.OperadoresFiltros._Mayor_Igual, New Tablas.TConjunto(CStr(_Param.Valor_Minimo)))
-            .Where(New Tablas.TField("C", "Cliente_ID"), Tablas.OperadoresFiltros._Menor_Igual, New Tablas.TConjunto(CStr(_Param.Valor_Maximo)))
+            .Where(New AccesoDatos.TField("C", "Cliente_ID"), AccesoDatos.OperadoresFiltros._Mayor_Igual, New AccesoDatos.TConjunto(CStr(_Param.Valor_Minimo)))
+            .Where(New AccesoDatos.TField("C", "Cliente_ID"), AccesoDatos.OperadoresFiltros._Menor_Igual, New AccesoDatos.TConjunto(CStr(_Param.Valor_Maximo)))
 
-            .Where(New Tablas.TField("C", "Tipo_id"), Tablas.OperadoresFiltros._In, New Tablas.TConjunto(_Param.TiposDeCliente))
-            .Where(New Tablas.TField("C", "Tipo_id"), Tablas.OperadoresFiltros._In, New Tablas.TConjunto(_Param.TiposDeCliente))
-            .Where(New Tablas.TField("C", "Emp_id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("T", "Emp_id"))
-            .Where(New Tablas.TField("C", "Tipo_id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("T", "Tipo_id"))
+            .Where(New AccesoDatos.TField("C", "Tipo_id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.TiposDeCliente))
+            .Where(New AccesoDatos.TField("C", "Tipo_id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.TiposDeCliente))
+            .Where(New AccesoDatos.TField("C", "Emp_id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("T", "Emp_id"))
+            .Where(New AccesoDatos.TField("C", "Tipo_id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("T", "Tipo_id"))
             ' Customers whose balance is exactly zero are dropped. A negative balance, from
             ' redeeming more than was earned, still appears.
-            .Where(_DifPuntos, Tablas.OperadoresFiltros._Distinto, New Tablas.TValue(0))
+            .Where(_DifPuntos, AccesoDatos.OperadoresFiltros._Distinto, New AccesoDatos.TValue(0))
 
             ' Rows are sorted by customer type name, then by customer name within each type.
-            .OrdenBy(New Tablas.TField("T", "Tipo_Nombre"), Tablas.TipoOrden._ASC)
-            .OrdenBy(New Tablas.TField("C", "Cliente_Nombre"), Tablas.TipoOrden._ASC)
+            .OrdenBy(New AccesoDatos.TField("T", "Tipo_Nombre"), AccesoDatos.TipoOrden._ASC)
+            .OrdenBy(New AccesoDatos.TField("C", "Cliente_Nombre"), AccesoDatos.TipoOrden._ASC)
         End With
 
     End Sub

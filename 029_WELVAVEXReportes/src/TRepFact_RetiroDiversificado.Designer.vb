@@ -1,4 +1,4 @@
-Imports Tablas = WELVAVEX.AccesoDatos
+Imports AccesoDatos = WELVAVEX.AccesoDatos
 
 Public Class TRepFact_RetiroDiversificado
 
@@ -12,28 +12,28 @@ Public Class TRepFact_RetiroDiversificado
 
         With _Query
 
-            .Selected(New Tablas.TField("C", "Emp_Id", "Emp_Id"))
-            .Selected(New Tablas.TField("C", "Suc_Id", "Suc_Id"))
-            .Selected(New Tablas.TField("C", "Suc_Nombre", "Suc_Nombre"))
-            .Selected(New Tablas.TField("A", "Retiro_Fecha", "Retiro_Fecha"))
-            .Selected(New Tablas.TField("B", "TipoGasto_Id", "TipoGasto_Id"))
-            .Selected(New Tablas.TField("B", "TipoGasto_Nombre", "TipoGasto_Nombre"))
-            .Selected(New Tablas.TSum(New Tablas.TField("A", "Retiro_Efectivo"), "Retiro_Efectivo"))
+            .Selected(New AccesoDatos.TField("C", "Emp_Id", "Emp_Id"))
+            .Selected(New AccesoDatos.TField("C", "Suc_Id", "Suc_Id"))
+            .Selected(New AccesoDatos.TField("C", "Suc_Nombre", "Suc_Nombre"))
+            .Selected(New AccesoDatos.TField("A", "Retiro_Fecha", "Retiro_Fecha"))
+            .Selected(New AccesoDatos.TField("B", "TipoGasto_Id", "TipoGasto_Id"))
+            .Selected(New AccesoDatos.TField("B", "TipoGasto_Nombre", "TipoGasto_Nombre"))
+            .Selected(New AccesoDatos.TSum(New AccesoDatos.TField("A", "Retiro_Efectivo"), "Retiro_Efectivo"))
 
-            .From(New Tablas.TFrom("Caja_Cierre_Retiro", "A", True))
-            .From(New Tablas.TFrom("Tipo_Gasto", "B", True))
-            .From(New Tablas.TFrom("Sucursal", "C", True))
+            .From(New AccesoDatos.TFrom("Caja_Cierre_Retiro", "A", True))
+            .From(New AccesoDatos.TFrom("Tipo_Gasto", "B", True))
+            .From(New AccesoDatos.TFrom("Sucursal", "C", True))
 
-            .Where(New Tablas.TField("A", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("B", "Emp_Id"))
-            .Where(New Tablas.TField("A", "TipoGasto_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("B", "TipoGasto_Id"))
-            .Where(New Tablas.TField("A", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("C", "Emp_id"))
-            .Where(New Tablas.TField("A", "Suc_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TField("C", "Suc_id"))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("B", "Emp_Id"))
+            .Where(New AccesoDatos.TField("A", "TipoGasto_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("B", "TipoGasto_Id"))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Emp_id"))
+            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Suc_id"))
 
-            .Where(New Tablas.TField("A", "Emp_Id"), Tablas.OperadoresFiltros._Igual, New Tablas.TValue(_Param.Empresa))
-            .Where(New Tablas.TField("C", "Suc_Id"), Tablas.OperadoresFiltros._In, New Tablas.TConjunto(_Param.Sucursales))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("C", "Suc_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.Sucursales))
 
-            .Where(New Tablas.TField("A", "Retiro_Fecha"), Tablas.OperadoresFiltros._Mayor_Igual, New Tablas.TValue(_Param.Fecha_Inicio))
-            .Where(New Tablas.TField("A", "Retiro_Fecha"), Tablas.OperadoresFiltros._Menor_Igual, New Tablas.TValue(_Param.Fecha_Fin))
+            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros._Mayor_Igual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros._Menor_Igual, New AccesoDatos.TValue(_Param.Fecha_Fin))
 
         End With
 
