@@ -225,7 +225,7 @@ Partial Public Class TSugerido
 
     Public Function AplicarConNegociacion(pNegociaciones As List(Of TRegSugeridoNegociacionProveedor)) As Boolean
         Dim sp As WELVAVEX.AccesoDatos.TStoreProcedure
-        Dim nEgo As TSugeridoNegociacionProveedor
+        Dim Negociacion As TSugeridoNegociacionProveedor
 
         Try
             If EstaAplicado() Then
@@ -236,15 +236,15 @@ Partial Public Class TSugerido
             _Transaccion.BeginTransaction()
 
 
-            nEgo = New TSugeridoNegociacionProveedor(_Transaccion.Conexion)
+            Negociacion = New TSugeridoNegociacionProveedor(_Transaccion.Conexion)
 
-            ' The single nEgo instance is reused and its Col is replaced on each pass. Every
+            ' The single Negociacion instance is reused and its Col is replaced on each pass. Every
             ' negotiation is inserted inside the open transaction before the apply procedure runs.
             ' An empty list inserts nothing and still applies.
             For Each neg As TRegSugeridoNegociacionProveedor In pNegociaciones
-                nEgo.Col = neg
-                If Not nEgo.Insert() Then
-                    _MsgError = nEgo.MSG_Error
+                Negociacion.Col = neg
+                If Not Negociacion.Insert() Then
+                    _MsgError = Negociacion.MSG_Error
                     _Transaccion.RollBack()
                     Return False
                 End If
