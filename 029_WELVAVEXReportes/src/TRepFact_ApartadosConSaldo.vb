@@ -15,8 +15,7 @@ Public Class TRepFact_ApartadosConSaldo
     End Sub
     Protected Overrides Sub Generar_Query()
 
-        Dim Qy As TQuery = _Query
-        With Qy
+        With _Query
 
             .Selected(New TField("A", "Emp_Id", "Emp_Id"))
             .Selected(New TField("A", "Suc_Id", "Suc_Id"))
