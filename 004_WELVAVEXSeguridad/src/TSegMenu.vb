@@ -156,8 +156,8 @@ Public Class TSegMenu
             ' case is reported as "No hay datos" and _Cols is reset.
             QJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Modulo_Id"))
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Menu_Padre"))
@@ -212,8 +212,8 @@ Public Class TSegMenu
     ''' </summary>
     Public Overrides Function List(ByVal Param As ParamFilter) As Boolean
         Try
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Modulo_Id"))
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Menu_Padre"))
@@ -267,8 +267,8 @@ Public Class TSegMenu
             QJoinRolXMenuFavoritos.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
             QJoinRolXMenuFavoritos.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("B", "Menu_Id", "Id"))
                 .Selected(New TField("A", "Menu_Padre", "Padre"))
                 .Selected(New TField("A", "Menu_Nombre", "Nombre"))
@@ -337,8 +337,8 @@ Public Class TSegMenu
             QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Modulo_Id"))
             QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Menu_Id", "Id"))
                 .Selected(New TField("A", "Menu_Padre", "Padre"))
                 .Selected(New TField("A", "Menu_Nombre_Corto", "Nombre"))
@@ -407,8 +407,8 @@ Public Class TSegMenu
             QJoinRolXMenu.Where(New TField(pTablaPermiso, "Modulo_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Modulo_Id"))
             QJoinRolXMenu.Where(New TField(pTablaPermiso, "Menu_Id"), OperadoresFiltros.Igual, New TField(pTablaMenu, "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Menu_Id", "Id"))
                 .Selected(New TField("A", "Menu_Padre", "Padre"))
                 .Selected(New TField("A", "Menu_Nombre_Corto", "Nombre"))
@@ -463,8 +463,8 @@ Public Class TSegMenu
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Menu_Id", "Id"))
                 .Selected(New TField("A", "Menu_Padre", "Padre"))
                 .Selected(New TField("A", "Menu_Nombre_Corto", "Nombre"))
@@ -513,8 +513,8 @@ Public Class TSegMenu
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 ' Distinct merges the copies that come from several roles granting the same menu.
                 ' A menu granted both to a role the user has and to one the user lacks still gives
                 ' two rows, because TienePermiso differs between them.
@@ -576,8 +576,8 @@ Public Class TSegMenu
             QJoinMenu.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("E", "Modulo_Id"))
             QJoinMenu.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("E", "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Usuario_id"))
                 .Selected(New TField("A", "Usuario_Nombre"))
                 .Selected(New TField("C", "Rol_Nombre"))
@@ -709,8 +709,8 @@ Public Class TSegMenu
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
             QJoinRolXUsuarioXMenu.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Modulo_Id"))
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Menu_Nombre"))
@@ -888,8 +888,8 @@ Public Class TSegMenu
             QJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
             QJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcion_Id))
 
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Modulo_Id"))
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Menu_Padre"))
@@ -1348,8 +1348,8 @@ Public Class TSegMenu
         Dim pRowDat As DataRow = Nothing
 
         Try
-            Dim QWho As New TQuery(_Transaccion.Conexion)
-            With QWho
+            Dim QSelect As New TQuery(_Transaccion.Conexion)
+            With QSelect
                 .Selected(New TField("A", "Menu_Id"))
                 .Selected(New TField("A", "Usuario_Id"))
                 .From(New TFrom("Seg_Menu_x_Usuario", "A", True))
@@ -1417,8 +1417,8 @@ Public Class TSegMenu
                 Dim pBandera As Boolean = True
                 Dim pRowOri As DataRow = Nothing
                 Dim pRowDat As DataRow = Nothing
-                Dim QWho As New TQuery(_Transaccion.Conexion)
-                With QWho
+                Dim QSelect As New TQuery(_Transaccion.Conexion)
+                With QSelect
                     .Selected(New TField("A", "Menu_Id"))
                     .From(New TFrom("Seg_Menu_x_Rol", "A", True))
                     .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
