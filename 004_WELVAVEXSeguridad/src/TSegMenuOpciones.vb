@@ -1380,16 +1380,16 @@ Namespace WELVAVEX.Seguridad
         Private Function Insertar_Menu_Opciones_x_Usuario(ByVal pDatos As DataTable) As Boolean
             Try
                 Dim dr As DataRow
-                Dim IWK As New TInsert(_Transaccion.Conexion)
+                Dim MiInsert As New TInsert(_Transaccion.Conexion)
                 For Each dr In pDatos.Rows
-                    IWK.Table = "Seg_Menu_Opciones_x_Usuario"
-                    IWK.Into("Modulo_Id", New TValue(dr("Modulo_Id")))
-                    IWK.Into("Menu_Id", New TValue(dr("Menu_Id")))
-                    IWK.Into("Opcion_Id", New TValue(dr("Opcion_Id")))
-                    IWK.Into("Usuario_Id", New TValue(dr("Usuario_Id")))
-                    IWK.Into("Opcion_Fec_Actualizacion", New TValue(Now))
-                    IWK.Execute()  'Ejecuta la insercion
-                    IWK.Clear()
+                    MiInsert.Table = "Seg_Menu_Opciones_x_Usuario"
+                    MiInsert.Into("Modulo_Id", New TValue(dr("Modulo_Id")))
+                    MiInsert.Into("Menu_Id", New TValue(dr("Menu_Id")))
+                    MiInsert.Into("Opcion_Id", New TValue(dr("Opcion_Id")))
+                    MiInsert.Into("Usuario_Id", New TValue(dr("Usuario_Id")))
+                    MiInsert.Into("Opcion_Fec_Actualizacion", New TValue(Now))
+                    MiInsert.Execute()  'Ejecuta la insercion
+                    MiInsert.Clear()
                 Next
                 Return True
             Catch ex As Exception
@@ -1639,14 +1639,14 @@ Namespace WELVAVEX.Seguridad
         Private Function GuardarBitacoraBorrarXParametro(ByVal pDatos As Integer) As Boolean
             Try
                 'Guarda a la bitacora el borrado de información de la tabla Seg_Menu_Opciones_x_Usuario
-                Dim IWK As New TInsert(_Transaccion.Conexion)
-                IWK.Table = "Bit_Tabla_Borrar"
-                IWK.Into("Tabla_Nombre", New TValue("Seg_Menu_Opciones_x_Usuario"))
-                IWK.Into("Consecutivo", New TValue(pDatos))
-                IWK.Into("Tabla_Fec_Borra", New TValue(Now))
-                If Not IWK.Execute() Then
-                    Save_Msg(Me, IWK.MSG_Error, "GuardarBitacoraBorrar")
-                    _MsgError = IWK.MSG_Error
+                Dim MiInsert As New TInsert(_Transaccion.Conexion)
+                MiInsert.Table = "Bit_Tabla_Borrar"
+                MiInsert.Into("Tabla_Nombre", New TValue("Seg_Menu_Opciones_x_Usuario"))
+                MiInsert.Into("Consecutivo", New TValue(pDatos))
+                MiInsert.Into("Tabla_Fec_Borra", New TValue(Now))
+                If Not MiInsert.Execute() Then
+                    Save_Msg(Me, MiInsert.MSG_Error, "GuardarBitacoraBorrar")
+                    _MsgError = MiInsert.MSG_Error
                     Return False
                 End If
                 Return True
@@ -1698,14 +1698,14 @@ Namespace WELVAVEX.Seguridad
                 'Guarda a la bitacora el borrado de información de la tabla Seg_Menu_Opciones_x_Usuario
                 'Si el cambio es de opciones a users
                 If pDatos.Rows(0)("Modulo_Id") = 2 Then
-                    Dim IWK As New TInsert(_Transaccion.Conexion)
-                    IWK.Table = "Bit_Tabla_Borrar"
-                    IWK.Into("Tabla_Nombre", New TValue("Seg_Menu_Opciones_x_Usuario"))
-                    IWK.Into("Consecutivo", New TValue(pDatos.Rows(0)("Usuario_Id")))
-                    IWK.Into("Tabla_Fec_Borra", New TValue(Now))
-                    If Not IWK.Execute() Then
-                        Save_Msg(Me, IWK.MSG_Error, "GuardarBitacoraBorrar")
-                        _MsgError = IWK.MSG_Error
+                    Dim MiInsert As New TInsert(_Transaccion.Conexion)
+                    MiInsert.Table = "Bit_Tabla_Borrar"
+                    MiInsert.Into("Tabla_Nombre", New TValue("Seg_Menu_Opciones_x_Usuario"))
+                    MiInsert.Into("Consecutivo", New TValue(pDatos.Rows(0)("Usuario_Id")))
+                    MiInsert.Into("Tabla_Fec_Borra", New TValue(Now))
+                    If Not MiInsert.Execute() Then
+                        Save_Msg(Me, MiInsert.MSG_Error, "GuardarBitacoraBorrar")
+                        _MsgError = MiInsert.MSG_Error
                         Return False
 
                     End If
