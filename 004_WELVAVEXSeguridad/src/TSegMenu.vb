@@ -720,7 +720,7 @@ Public Class TSegMenu
                 .From(QJoinRolXUsuarioXMenu)
                 .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
                 .Where(New TField("A", "Menu_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pMenu_Nombre))
-                .Where(New TField("C", "Usuario_Id"), OperadoresFiltros.No_Es_Nulo)
+                .Where(New TField("C", "Usuario_Id"), 10)
                 .OrdenBy("A", "Menu_Orden")
 
                 If .Open Then
