@@ -56,7 +56,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -68,7 +68,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -188,7 +188,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -200,7 +200,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -331,7 +331,7 @@ Partial Public Class TInventario
 
             ' An exception replaces the whole result, so the failed rows gathered before it are
             ' not returned.
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -396,7 +396,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -546,7 +546,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -554,7 +554,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -951,7 +951,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -992,7 +992,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -1004,7 +1004,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -1054,7 +1054,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -1066,7 +1066,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -1111,7 +1111,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -1123,7 +1123,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -1170,7 +1170,7 @@ Partial Public Class TInventario
 
                 Else
 
-                    lDataSet = GenereDSError(CStr(Inventario.MSG_Error))
+                    lDataSet = GenereDSError(Inventario.MSG_Error)
 
                 End If
 
@@ -1182,7 +1182,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -1303,7 +1303,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
@@ -1366,7 +1366,7 @@ Partial Public Class TInventario
 
         Catch ex As Exception
 
-            lDataSet = GenereDSError(CStr(ex.Message))
+            lDataSet = GenereDSError(ex.Message)
 
         Finally
 
