@@ -151,11 +151,11 @@ Partial Public Class TInterfazCedi
                     __DdMovDetalle.Item("Detalle_Cantidad_Rec") = Dr.Item("Cantidad_Entregada")
                     __DdMovDetalle.Item("Detalle_Cantidad_Consignacion") = 0
                     __DdMovDetalle.Item("Detalle_Cantidad_Firme") = Dr.Item("Cantidad_Entregada")
-                    __DdMovDetalle.Item("Detalle_Costo_Bruto_Unitario") = CDbl(__Libro.Costo_Actual)
+                    __DdMovDetalle.Item("Detalle_Costo_Bruto_Unitario") = __Libro.Costo_Actual
                     __DdMovDetalle.Item("Detalle_Costo_Unitario") = __Costo_Actual
                     __DdMovDetalle.Item("Detalle_Precio_Unitario") = __Libro.Precio
                     __DdMovDetalle.Item("Detalle_SubTotal") = (__Costo_Actual * Dr.Item("Cantidad_Entregada"))
-                    __DdMovDetalle.Item("Detalle_Costo_Unitario_Ant") = CDbl(__Libro.Costo_Actual)
+                    __DdMovDetalle.Item("Detalle_Costo_Unitario_Ant") = __Libro.Costo_Actual
                     __DdMovDetalle.Item("Detalle_Costo_Bruto_Anterior") = 0.0
                     __DdMovDetalle.Item("Detalle_Estado") = "GU"
                     __DdMovDetalle.Item("Articulo_Codigo_Principal") = __Libro.Codigo_Principal

@@ -311,7 +311,7 @@ Partial Public Class TInterfazCedi
 
             Dim dbNeto As Double = 0
             ' Net equals gross − discount + tax + expense, using the totals accumulated above.
-            dbNeto = dblCostoBrutoOrden - CDbl(_InterfazMasiva.ColsOrden.Descuento) + CDbl(_InterfazMasiva.ColsOrden.Impuesto) + CDbl(_InterfazMasiva.ColsOrden.Gasto)
+            dbNeto = dblCostoBrutoOrden - _InterfazMasiva.ColsOrden.Descuento + _InterfazMasiva.ColsOrden.Impuesto + _InterfazMasiva.ColsOrden.Gasto
 
             'Encabezados de orden local
             _InterfazMasiva.ColsOrden.Prov_Id = _Interfaz.Data.Tables("CEFA_SELTAVEX_ENV_ENTREGA").Rows(0).Item("Proveedor")
@@ -329,12 +329,12 @@ Partial Public Class TInterfazCedi
                 ' Header amounts are stored as formatted text with two decimals and a group
                 ' separator, e.g. 12345.678 becomes "12,345.68" under a culture that uses those
                 ' separators.
-                .Item("Orden_Costo_Bruto") = Format(CDbl(dblCostoBrutoOrden), "###,##0.00")
-                .Item("Orden_Descuento") = Format(CDbl(_InterfazMasiva.ColsOrden.Descuento), "###,##0.00")
-                .Item("Orden_Impuesto") = Format(CDbl(_InterfazMasiva.ColsOrden.Impuesto), "###,##0.00")
-                .Item("Orden_Gasto") = Format(CDbl(_InterfazMasiva.ColsOrden.Gasto), "###,##0.00")
-                .Item("Orden_Bonificacion_Monto") = Format(CDbl(_InterfazMasiva.ColsOrden.Monto_Bonificacion), "###,##0.00")
-                .Item("Orden_Costo_Neto") = Format(CDbl(dbNeto), "###,##0.00")
+                .Item("Orden_Costo_Bruto") = Format(dblCostoBrutoOrden, "###,##0.00")
+                .Item("Orden_Descuento") = Format(_InterfazMasiva.ColsOrden.Descuento, "###,##0.00")
+                .Item("Orden_Impuesto") = Format(_InterfazMasiva.ColsOrden.Impuesto, "###,##0.00")
+                .Item("Orden_Gasto") = Format(_InterfazMasiva.ColsOrden.Gasto, "###,##0.00")
+                .Item("Orden_Bonificacion_Monto") = Format(_InterfazMasiva.ColsOrden.Monto_Bonificacion, "###,##0.00")
+                .Item("Orden_Costo_Neto") = Format(dbNeto, "###,##0.00")
                 .Item("Orden_Estado") = "GU"
                 .Item("Orden_Consignacion") = False
                 .Item("Orden_Fecha_Crea") = Now

@@ -145,13 +145,13 @@ Partial Public Class TInterfazCedi
                                     DrDetalle.Item("Detalle_Cantidad_Rec") = Cantidad
                                     DrDetalle.Item("Detalle_Cantidad_Consignacion") = 0
                                     DrDetalle.Item("Detalle_Cantidad_Firme") = Cantidad
-                                    DrDetalle.Item("Detalle_Costo_Bruto_Unitario") = CDbl(DtArticulo.Costo_Actual)
+                                    DrDetalle.Item("Detalle_Costo_Bruto_Unitario") = DtArticulo.Costo_Actual
                                     DrDetalle.Item("Detalle_Costo_Unitario") = Costo_Unitario
                                     DrDetalle.Item("Detalle_Precio_Unitario") = DtArticulo.Precio
                                     ' The subtotal uses the rounded cost and the signed quantity,
                                     ' so outflow lines give negative amounts.
                                     DrDetalle.Item("Detalle_SubTotal") = Costo_Unitario * Cantidad
-                                    DrDetalle.Item("Detalle_Costo_Unitario_Ant") = CDbl(DtArticulo.Costo_Actual)
+                                    DrDetalle.Item("Detalle_Costo_Unitario_Ant") = DtArticulo.Costo_Actual
                                     DrDetalle.Item("Detalle_Costo_Bruto_Anterior") = 0.0
                                     DrDetalle.Item("Detalle_Estado") = "GU"
                                     DrDetalle.Item("Articulo_Codigo_Principal") = DtArticulo.Codigo_Principal
