@@ -79,19 +79,19 @@ Partial Public Class TExpress
         ' Only the values 1 to 7 have names. Zero, negative numbers and any value above 7
         ' return an empty string.
         Select Case pTipo
-            Case 1
+            Case TipoPago.c_Efectivo
                 nombre = "EFECTIVO"
-            Case 2
+            Case TipoPago.c_Tarjeta
                 nombre = "TARJETA"
-            Case 3
+            Case TipoPago.c_Cupones
                 nombre = "CUPONES"
-            Case 4
+            Case TipoPago.c_Cheque
                 nombre = "CHEQUE"
-            Case 5
+            Case TipoPago.c_MonedaExtranjera
                 nombre = "MONEDA EXT."
-            Case 6
+            Case TipoPago.c_NotaCredito
                 nombre = "NOTA CRE."
-            Case 7
+            Case TipoPago.c_Monedero
                 nombre = "MONEDERO"
         End Select
 
