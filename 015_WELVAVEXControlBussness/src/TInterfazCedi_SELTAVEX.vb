@@ -38,14 +38,14 @@ Public Class TInterfazCedi_SELTAVEX
                 ' Only Tipo 1 and 2 send anything; any other Tipo does nothing and returns an
                 ' empty DataSet.
                 Select Case LDCredeciales.Tipo
-                    Case 1  'ENTIDAD CONTROL_PEDIDO
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Enviar_Control_Pedido  'ENTIDAD CONTROL_PEDIDO
                         If IFLDInsert.Enviar_Control_Pedido() Then
 
                         Else
                             _Transaccion.Conexion.Close()
                             Throw New Exception(IFLDInsert.MSG_Error)
                         End If
-                    Case 2  'ENTIDAD CONTROL_DEVOLUCION
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Enviar_Control_Devolucion  'ENTIDAD CONTROL_DEVOLUCION
                         If IFLDInsert.Enviar_Control_Devolucion() Then
 
                         Else
@@ -92,11 +92,11 @@ Public Class TInterfazCedi_SELTAVEX
                 ' Only Tipo 3 and 4 run a query, but Data is returned for every Tipo, and
                 ' MSG_Error is copied into _MsgError even on success.
                 Select Case LDCredeciales.Tipo
-                    Case 3  'ENTIDAD CONTROL_GENERAL
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Listar_Control  'ENTIDAD CONTROL_GENERAL
                         If Not IFLDInsert.List_Control() Then
                             Throw New Exception(IFLDInsert.MSG_Error)
                         End If
-                    Case 4  'ENTIDAD CONTROL_ENTREGA
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Listar_Entrega  'ENTIDAD CONTROL_ENTREGA
                         If Not IFLDInsert.List_Entrega() Then
                             Throw New Exception(IFLDInsert.MSG_Error)
                         End If
@@ -143,13 +143,13 @@ Public Class TInterfazCedi_SELTAVEX
                 ' Tipo 5 updates control and 6 updates delivery; other values leave the result
                 ' as an empty DataSet.
                 Select Case LDCredeciales.Tipo
-                    Case 5  'ENTIDAD CONTROL_GENERAL
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Actualizar_Control  'ENTIDAD CONTROL_GENERAL
                         If IFLDInsert.Update_Control() Then
 
                         Else
                             Throw New Exception(IFLDInsert.MSG_Error)
                         End If
-                    Case 6  'ENTIDAD CONTROL_ENTREGA
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Actualizar_Entrega  'ENTIDAD CONTROL_ENTREGA
                         If IFLDInsert.Update_Entrega() Then
 
                         Else
@@ -196,7 +196,7 @@ Public Class TInterfazCedi_SELTAVEX
                 IFLDInsert.Cols = pData
                 ' Only Tipo 7 removes anything; other values return an empty DataSet.
                 Select Case LDCredeciales.Tipo
-                    Case 7   'ENTIDAD CONTROL_ENTREGA
+                    Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Remover_Control_Entrega   'ENTIDAD CONTROL_ENTREGA
                         If Not IFLDInsert.Remove_Control_Entrega() Then
                             Throw New Exception(IFLDInsert.MSG_Error)
                         End If
