@@ -115,9 +115,9 @@ Public Class TLealtad
 
             ' Types 1 and 4 add points, while 3, 5 and 8 subtract them; any other type keeps
             ' SUMA. Returns also append Factura_Devolucion_Efectivo to the transaction id.
-            If vTipoDoc_Id = 1 Or vTipoDoc_Id = 4 Then
+            If vTipoDoc_Id = TTipoDoc.Factura_Contado Or vTipoDoc_Id = TTipoDoc.Factura_Credito Then
                 vTipoPlan = "SUMA"
-            ElseIf vTipoDoc_Id = 3 Or vTipoDoc_Id = 5 Or vTipoDoc_Id = 8 Then
+            ElseIf vTipoDoc_Id = TTipoDoc.Devolucion Or vTipoDoc_Id = TTipoDoc.Nota_Credito Or vTipoDoc_Id = TTipoDoc.Anular_Apartado Then
 
                 vTransaccion_Id += "|" & drEnc.Item("Factura_Devolucion_Efectivo")
                 vTipoPlan = "RESTA"
@@ -237,7 +237,7 @@ Public Class TLealtad
                     vTipoPlan = "RESTA"
                 End If
 
-            ElseIf vTipoPlan = "RESTA" And vTipoDoc_Id = 3 Then
+            ElseIf vTipoPlan = "RESTA" And vTipoDoc_Id = TTipoDoc.Devolucion Then
 
                 '--------------------------------------------------------------------------------------------
                 '   LA TARJETA PUEDE SER DIFERENTE A LA DE LA TRANSACCION DEVOLUCION
@@ -339,7 +339,7 @@ Public Class TLealtad
                     ' accepted, and only for sales (types 1 and 4) whose Factura_Origen is EC,
                     ' EX or PU. A failure from here on returns False even though the points
                     ' were already sent.
-                    If (vLoteInterfaz = "EC" Or vLoteInterfaz = "EX" Or vLoteInterfaz = "PU") And (vTipoDoc_Id = 1 Or vTipoDoc_Id = 4) Then
+                    If (vLoteInterfaz = "EC" Or vLoteInterfaz = "EX" Or vLoteInterfaz = "PU") And (vTipoDoc_Id = TTipoDoc.Factura_Contado Or vTipoDoc_Id = TTipoDoc.Factura_Credito) Then
 
                         If vFormaPago_Pago_EFE Then
                             ' If no order payment row matches, this throws and the call
