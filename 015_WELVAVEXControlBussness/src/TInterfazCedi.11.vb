@@ -61,7 +61,7 @@ Partial Public Class TInterfazCedi
 
             ' Only 0 and 1 are accepted. 0 adds the quantity to stock and 1 takes it out, as the
             ' sign rule for Detalle_Cantidad shows.
-            If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> 0 And pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> 1 Then
+            If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> Tipo_Mov_Clasificacion.Suma And pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> Tipo_Mov_Clasificacion.Resta Then
                 _MsgError = "Hubo un error, el tipo de movimiento no es el aceptado, movimiento: " + pInterfazMasiva.ColsTipoMovimiento.Tipo_Id.ToString
                 pInterfaz.Modify_Mensaja_Error_Control_SQL(_MsgError, pDrControl)
                 Throw New Exception(_MsgError)
@@ -119,7 +119,7 @@ Partial Public Class TInterfazCedi
                         Int_CantErrores += 1
                         Continue For
                     End If
-                    If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 1 Then
+                    If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Resta Then
                         ' For an outflow, the free stock (existence minus committed) must cover
                         ' the quantity. With 10 on hand, 3 committed and 8 requested, the result
                         ' is -1 and the line is rejected.
@@ -147,7 +147,7 @@ Partial Public Class TInterfazCedi
                     __DdMovDetalle.Item("Detalle_Bulto") = 0
                     ' Outflows are stored as negative quantities, so 5 delivered becomes -5. The
                     ' received and firm quantities keep the value as sent.
-                    __DdMovDetalle.Item("Detalle_Cantidad") = IIf(pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 0, Dr.Item("Cantidad_Entregada"), (Dr.Item("Cantidad_Entregada") * (-1)))
+                    __DdMovDetalle.Item("Detalle_Cantidad") = IIf(pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Suma, Dr.Item("Cantidad_Entregada"), (Dr.Item("Cantidad_Entregada") * (-1)))
                     __DdMovDetalle.Item("Detalle_Cantidad_Rec") = Dr.Item("Cantidad_Entregada")
                     __DdMovDetalle.Item("Detalle_Cantidad_Consignacion") = 0
                     __DdMovDetalle.Item("Detalle_Cantidad_Firme") = Dr.Item("Cantidad_Entregada")

@@ -55,7 +55,7 @@ Partial Public Class TInterfazCedi
             Else
                 ' Only movement types 0 and 1 are accepted. Any other value stops processing with
                 ' the error saved on the control row.
-                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 0 Or pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 1 Then
+                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Suma Or pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Resta Then
                     'Bien
                 Else
                     _MsgError = "Hubo un error, el tipo de movimiento no es el aceptado, movimiento: " & pInterfazMasiva.ColsTipoMovimiento.Tipo_Id.ToString
@@ -116,11 +116,11 @@ Partial Public Class TInterfazCedi
                             Else
                                 ' Type 1 is treated as an outflow and stored as a negative
                                 ' quantity. Type 0 stays positive.
-                                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 1 Then
+                                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Resta Then
                                     Cantidad = (Cantidad * -1)
                                 End If
                                 'OBTENER EXISTENCIAS------------------------
-                                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = 1 AndAlso ((DtArticulo.Existencia - DtArticulo.Comprometido) + Cantidad) < 0 Then
+                                If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento = Tipo_Mov_Clasificacion.Resta AndAlso ((DtArticulo.Existencia - DtArticulo.Comprometido) + Cantidad) < 0 Then
                                     'Ajuste Egreso
                                     _MsgError = "La existencia es menor a la cantidad del ajuste"
                                     pInterfaz.Modify_Mensaja_Error_Entrega_SELTAVEX(_MsgError, DrEntrega)

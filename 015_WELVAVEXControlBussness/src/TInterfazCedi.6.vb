@@ -61,7 +61,7 @@ Partial Public Class TInterfazCedi
             End If
 
             ' Only a movement type whose Tipo_Movimiento is 0 is accepted here.
-            If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> 0 Then
+            If pInterfazMasiva.ColsTipoMovimiento.Tipo_Movimiento <> Tipo_Mov_Clasificacion.Suma Then
                 _MsgError = "Hubo un error, el tipo de movimiento no es el aceptado, movimiento: " & pInterfazMasiva.ColsTipoMovimiento.Tipo_Id.ToString
                 pInterfaz.Modify_Mensaja_Error_Control_SELTAVEX(_MsgError, pDrControl)
                 Throw New Exception(_MsgError)
