@@ -79,30 +79,30 @@ Public Class TInterfazCedi_SELTAVEX
 
         ' Built before the Try so that the Finally block can always reach its interface
         ' connection.
-        Dim IFLDInsert As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
+        Dim IFLDList As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
         Dim res As DataSet = Nothing
 
         Try
-            If IFLDInsert.Aplica_Interfaz Then
-                If Not IFLDInsert.Conexion_Valida Then
-                    Throw New Exception(IFLDInsert.MSG_Error)
+            If IFLDList.Aplica_Interfaz Then
+                If Not IFLDList.Conexion_Valida Then
+                    Throw New Exception(IFLDList.MSG_Error)
                 End If
 
-                IFLDInsert.Cols = pData
+                IFLDList.Cols = pData
                 ' Only Tipo 3 and 4 run a query, but Data is returned for every Tipo, and
                 ' MSG_Error is copied into _MsgError even on success.
                 Select Case LDCredeciales.Tipo
                     Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Listar_Control  'ENTIDAD CONTROL_GENERAL
-                        If Not IFLDInsert.List_Control() Then
-                            Throw New Exception(IFLDInsert.MSG_Error)
+                        If Not IFLDList.List_Control() Then
+                            Throw New Exception(IFLDList.MSG_Error)
                         End If
                     Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Listar_Entrega  'ENTIDAD CONTROL_ENTREGA
-                        If Not IFLDInsert.List_Entrega() Then
-                            Throw New Exception(IFLDInsert.MSG_Error)
+                        If Not IFLDList.List_Entrega() Then
+                            Throw New Exception(IFLDList.MSG_Error)
                         End If
                 End Select
-                res = IFLDInsert.Data
-                _MsgError = IFLDInsert.MSG_Error
+                res = IFLDList.Data
+                _MsgError = IFLDList.MSG_Error
             Else
                 Throw New Exception($"No Aplica Interfaz Tercero")
             End If
@@ -110,8 +110,8 @@ Public Class TInterfazCedi_SELTAVEX
             _MsgError = ex.Message
             res = GenereDSError(_MsgError)
         Finally
-            If IFLDInsert.Transaccion_Interfaz.Conexion.Open Then
-                IFLDInsert.Transaccion_Interfaz.Conexion.Close()
+            If IFLDList.Transaccion_Interfaz.Conexion.Open Then
+                IFLDList.Transaccion_Interfaz.Conexion.Close()
             End If
             If _Transaccion.Conexion.Open Then
                 _Transaccion.Conexion.Close()
@@ -130,30 +130,30 @@ Public Class TInterfazCedi_SELTAVEX
             Throw New Exception(_MsgError)
         End If
 
-        Dim IFLDInsert As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
+        Dim IFLDUpdate As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
         Dim res As New DataSet
 
         Try
-            If IFLDInsert.Aplica_Interfaz Then
-                If Not IFLDInsert.Conexion_Valida Then
-                    Throw New Exception(IFLDInsert.MSG_Error)
+            If IFLDUpdate.Aplica_Interfaz Then
+                If Not IFLDUpdate.Conexion_Valida Then
+                    Throw New Exception(IFLDUpdate.MSG_Error)
                 End If
 
-                IFLDInsert.Cols = pData
+                IFLDUpdate.Cols = pData
                 ' Tipo 5 updates control and 6 updates delivery; other values leave the result
                 ' as an empty DataSet.
                 Select Case LDCredeciales.Tipo
                     Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Actualizar_Control  'ENTIDAD CONTROL_GENERAL
-                        If IFLDInsert.Update_Control() Then
+                        If IFLDUpdate.Update_Control() Then
 
                         Else
-                            Throw New Exception(IFLDInsert.MSG_Error)
+                            Throw New Exception(IFLDUpdate.MSG_Error)
                         End If
                     Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Actualizar_Entrega  'ENTIDAD CONTROL_ENTREGA
-                        If IFLDInsert.Update_Entrega() Then
+                        If IFLDUpdate.Update_Entrega() Then
 
                         Else
-                            Throw New Exception(IFLDInsert.MSG_Error)
+                            Throw New Exception(IFLDUpdate.MSG_Error)
                         End If
                     Case Else   'NO ADMITIDO
 
@@ -165,8 +165,8 @@ Public Class TInterfazCedi_SELTAVEX
             _MsgError = ex.Message
             res = GenereDSError(_MsgError)
         Finally
-            If IFLDInsert.Transaccion_Interfaz.Conexion.Open Then
-                IFLDInsert.Transaccion_Interfaz.Conexion.Close()
+            If IFLDUpdate.Transaccion_Interfaz.Conexion.Open Then
+                IFLDUpdate.Transaccion_Interfaz.Conexion.Close()
             End If
             If _Transaccion.Conexion.Open Then
                 _Transaccion.Conexion.Close()
@@ -184,21 +184,21 @@ Public Class TInterfazCedi_SELTAVEX
             Throw New Exception(_MsgError)
         End If
 
-        Dim IFLDInsert As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
+        Dim IFLDRemove As New InterfazCedi.TCediInterfaz_SELTAVEX(_Transaccion.Conexion, LDCredeciales)
         Dim res As New DataSet
 
         Try
-            If IFLDInsert.Aplica_Interfaz Then
-                If Not IFLDInsert.Conexion_Valida Then
-                    Throw New Exception(IFLDInsert.MSG_Error)
+            If IFLDRemove.Aplica_Interfaz Then
+                If Not IFLDRemove.Conexion_Valida Then
+                    Throw New Exception(IFLDRemove.MSG_Error)
                 End If
 
-                IFLDInsert.Cols = pData
+                IFLDRemove.Cols = pData
                 ' Only Tipo 7 removes anything; other values return an empty DataSet.
                 Select Case LDCredeciales.Tipo
                     Case InterfazCedi.TCediInterfaz.UrlWebApiAcciones.Remover_Control_Entrega   'ENTIDAD CONTROL_ENTREGA
-                        If Not IFLDInsert.Remove_Control_Entrega() Then
-                            Throw New Exception(IFLDInsert.MSG_Error)
+                        If Not IFLDRemove.Remove_Control_Entrega() Then
+                            Throw New Exception(IFLDRemove.MSG_Error)
                         End If
                     Case Else
 
@@ -210,8 +210,8 @@ Public Class TInterfazCedi_SELTAVEX
             _MsgError = ex.Message
             res = GenereDSError(_MsgError)
         Finally
-            If IFLDInsert.Transaccion_Interfaz.Conexion.Open Then
-                IFLDInsert.Transaccion_Interfaz.Conexion.Close()
+            If IFLDRemove.Transaccion_Interfaz.Conexion.Open Then
+                IFLDRemove.Transaccion_Interfaz.Conexion.Close()
             End If
             If _Transaccion.Conexion.Open Then
                 _Transaccion.Conexion.Close()
