@@ -112,15 +112,15 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TVideoProgramaXSucursal(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Insert() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TVideoProgramaXSucursal(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Insert() Then
+                    MSG_Error = _Table.MSG_Error
                 Else
                     ' Programa_Id is read after Insert, so any value Insert wrote into Col is
                     ' the one reported. The same Programa_Id appears on every branch row of
                     ' one program, so this reply doesn't identify the branch.
-                    MSG_Error = "ID:" & _TableMoneda.Col.Programa_Id
+                    MSG_Error = "ID:" & _Table.Col.Programa_Id
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -141,10 +141,10 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TVideoProgramaXSucursal(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Modify() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TVideoProgramaXSucursal(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Modify() Then
+                    MSG_Error = _Table.MSG_Error
                 End If
             Else
                 MSG_Error = "Conexion invalid!"

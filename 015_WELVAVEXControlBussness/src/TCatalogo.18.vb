@@ -550,11 +550,11 @@ Partial Public Class TCatalogo
         Cliente_Frecuente_ConsultaArticulosAsociados = Nothing
         Try
             If ValidarConexion(pConexion) Then
-                Dim mColor As New TClienteFrecuente(_Transaccion.Conexion)
-                If (mColor.ConsultarArticulosAsociados(pParam)) Then
-                    Cliente_Frecuente_ConsultaArticulosAsociados = mColor.Data
+                Dim mObjCat As New TClienteFrecuente(_Transaccion.Conexion)
+                If (mObjCat.ConsultarArticulosAsociados(pParam)) Then
+                    Cliente_Frecuente_ConsultaArticulosAsociados = mObjCat.Data
                 Else
-                    Cliente_Frecuente_ConsultaArticulosAsociados = GenereDSError(mColor.MSG_Error)
+                    Cliente_Frecuente_ConsultaArticulosAsociados = GenereDSError(mObjCat.MSG_Error)
                 End If
             Else
                 Cliente_Frecuente_ConsultaArticulosAsociados = GenereDSError("Conexión inválida")

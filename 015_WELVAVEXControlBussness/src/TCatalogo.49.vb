@@ -507,8 +507,8 @@ Partial Public Class TCatalogo
 
         Try
             If Me.ValidarConexion(pConexion) Then
-                Dim ClienteFrecuente As New TPromocionCupon(Me._Transaccion.Conexion)
-                lResp = ClienteFrecuente.Consultar_Articulos_Por_Asociar(pParam)
+                Dim Cupon As New TPromocionCupon(Me._Transaccion.Conexion)
+                lResp = Cupon.Consultar_Articulos_Por_Asociar(pParam)
             End If
         Catch ex As Exception
             lResp = Nothing
@@ -526,9 +526,9 @@ Partial Public Class TCatalogo
         Dim lResp As DataSet = Nothing
         Try
             If Me.ValidarConexion(pConexion) Then
-                Dim Ofi As New TPromocionCupon(Me._Transaccion.Conexion)
-                Ofi.Col.Emp_Id = pEmp_Id
-                Ofi.Col.Promocion_Cupon_Id = pPromocion_Id
+                Dim Cupon As New TPromocionCupon(Me._Transaccion.Conexion)
+                Cupon.Col.Emp_Id = pEmp_Id
+                Cupon.Col.Promocion_Cupon_Id = pPromocion_Id
 
                 ' When no product set is supplied, the candidates come from
                 ' TClienteFrecuente.Consultar_Articulos_Por_Asociar using pParam. pParam is used
@@ -544,14 +544,14 @@ Partial Public Class TCatalogo
                 ' as "No existen Artículos" rather than with the lookup's own message.
                 If pArticulos IsNot Nothing Then
 
-                    Ofi.Data = pArticulos
+                    Cupon.Data = pArticulos
 
-                    If Not Ofi.Insertar_Articulos_Asociados(pDescuento, pPorcentaje, pMonto, pPiezasBase, pPiezasNoCobrar) Then
-                        lResp = Me.GenereDSError(Ofi.MSG_Error)
+                    If Not Cupon.Insertar_Articulos_Asociados(pDescuento, pPorcentaje, pMonto, pPiezasBase, pPiezasNoCobrar) Then
+                        lResp = Me.GenereDSError(Cupon.MSG_Error)
                     Else
                         ' On success the result is Articulos_Ya_Asociados, so the caller must tell
                         ' this dataset apart from one built by GenereDSError.
-                        lResp = Ofi.Articulos_Ya_Asociados
+                        lResp = Cupon.Articulos_Ya_Asociados
                     End If
 
                 Else

@@ -299,8 +299,8 @@ Partial Public Class TCatalogo
         FE_Lista = Nothing
         Try
             If (ValidarConexion(pConexion)) Then
-                Dim TblCtaGasto As New TFE_Identificacion_Tributaria(_Transaccion.Conexion)
-                FE_Lista = TblCtaGasto.Lista(pParam)
+                Dim T_FE_Identificacion_Tributaria As New TFE_Identificacion_Tributaria(_Transaccion.Conexion)
+                FE_Lista = T_FE_Identificacion_Tributaria.Lista(pParam)
             End If
         Catch ex As Exception
             FE_Lista = Nothing

@@ -353,13 +353,13 @@ Partial Public Class TCatalogo
         ArticuloInfo_ListKey = Nothing
         Try
             If Me.ValidarConexion(pConexion) Then
-                Dim Favorito As New WELVAVEX.Catalogos.TArticuloInfo(Me._Transaccion.Conexion)
-                Favorito.Col.Emp_Id = pEmp_Id
-                Favorito.Col.Articulo_Id = pArticulo_Id
-                If Favorito.ListKey Then
-                    ArticuloInfo_ListKey = Favorito.Col
+                Dim ArticuloInfo As New WELVAVEX.Catalogos.TArticuloInfo(Me._Transaccion.Conexion)
+                ArticuloInfo.Col.Emp_Id = pEmp_Id
+                ArticuloInfo.Col.Articulo_Id = pArticulo_Id
+                If ArticuloInfo.ListKey Then
+                    ArticuloInfo_ListKey = ArticuloInfo.Col
                 End If
-                Favorito = Nothing
+                ArticuloInfo = Nothing
             End If
         Catch ex As Exception
             ArticuloInfo_ListKey = Nothing
@@ -375,8 +375,8 @@ Partial Public Class TCatalogo
         ArticuloInfo_Lista = Nothing
         Try
             If Me.ValidarConexion(pConexion) Then
-                Dim Favorito As New WELVAVEX.Catalogos.TArticuloInfo(Me._Transaccion.Conexion)
-                ArticuloInfo_Lista = Favorito.Lista(pParam)
+                Dim ArticuloInfo As New WELVAVEX.Catalogos.TArticuloInfo(Me._Transaccion.Conexion)
+                ArticuloInfo_Lista = ArticuloInfo.Lista(pParam)
             End If
         Catch ex As Exception
             ArticuloInfo_Lista = Nothing

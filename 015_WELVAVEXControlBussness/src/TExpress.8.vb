@@ -34,13 +34,13 @@ Partial Public Class TExpress
 
             If ValidarConexion(pConexion) Then
 
-                Dim ahorros As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
-                ahorros.Col.Emp_Id = pEmpresa
-                ahorros.Col.CC_Id = pCallCenter
-                ahorros.Col.Orden_Id = pOrden
+                Dim tm_Exp_Orden_Encabezado_Par As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
+                tm_Exp_Orden_Encabezado_Par.Col.Emp_Id = pEmpresa
+                tm_Exp_Orden_Encabezado_Par.Col.CC_Id = pCallCenter
+                tm_Exp_Orden_Encabezado_Par.Col.Orden_Id = pOrden
 
                 Lista = New List(Of Object)
-                result = ahorros.AR_Obtener_Productos_Orden
+                result = tm_Exp_Orden_Encabezado_Par.AR_Obtener_Productos_Orden
 
             Else
                 result = Nothing
@@ -64,12 +64,12 @@ Partial Public Class TExpress
 
             If ValidarConexion(pConexion) Then
 
-                Dim ahorros As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
-                ahorros.Col.Emp_Id = pEmpresa
-                ahorros.Col.CC_Id = pCallCenter
+                Dim tm_Exp_Orden_Encabezado_Par As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
+                tm_Exp_Orden_Encabezado_Par.Col.Emp_Id = pEmpresa
+                tm_Exp_Orden_Encabezado_Par.Col.CC_Id = pCallCenter
 
                 Lista = New List(Of Object)
-                result = ahorros.AR_Obtener_Productos_Ordenes(ordenes)
+                result = tm_Exp_Orden_Encabezado_Par.AR_Obtener_Productos_Ordenes(ordenes)
 
             Else
                 result = Nothing
@@ -473,15 +473,15 @@ Partial Public Class TExpress
 
             If ValidarConexion(pConexion) Then
 
-                Dim ahorros As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
-                ahorros.Col.Emp_Id = pEmpresa
-                ahorros.Col.CC_Id = pCallCenter
+                Dim tm_Exp_Orden_Encabezado_Par As New TExp_Orden_Encabezado_Par(_Transaccion.Conexion)
+                tm_Exp_Orden_Encabezado_Par.Col.Emp_Id = pEmpresa
+                tm_Exp_Orden_Encabezado_Par.Col.CC_Id = pCallCenter
                 ' Unlike AR_Obtener_Productos_Orden, this also sets Suc_Factura, from
                 ' sucursalId.
-                ahorros.Col.Suc_Factura = sucursalId
-                ahorros.Col.Orden_Id = ordenId
+                tm_Exp_Orden_Encabezado_Par.Col.Suc_Factura = sucursalId
+                tm_Exp_Orden_Encabezado_Par.Col.Orden_Id = ordenId
                 Lista = New List(Of Object)
-                result = ahorros.Picking_Obtener_Productos_Orden
+                result = tm_Exp_Orden_Encabezado_Par.Picking_Obtener_Productos_Orden
 
             Else
                 result = Nothing

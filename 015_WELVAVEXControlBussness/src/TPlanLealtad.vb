@@ -417,14 +417,14 @@ Public Class TPlanLealtad
 																										pMonto As Double) As String
 		Dim Msg As String = ""
 
-		Dim Socio As New TMonederoTarjetaPlanLealtad(_Transaccion.Conexion)
+		Dim Tarjeta As New TMonederoTarjetaPlanLealtad(_Transaccion.Conexion)
 
-		Socio.Col.Id = pTarjeta_Id
+		Tarjeta.Col.Id = pTarjeta_Id
 
 		If ValidarConexion(pConexion) Then
 
-			If Not Socio.RecargaGifsCard(pMonto) Then
-				Msg = Socio.MSG_Error
+			If Not Tarjeta.RecargaGifsCard(pMonto) Then
+				Msg = Tarjeta.MSG_Error
 			End If
 
 		Else

@@ -737,8 +737,8 @@ Public Class TSincronizacion
         Dim lMsgError As Boolean = False
         Try
             If ValidarConexion(pConexion) = True Then
-                Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
-                If lPrecio.Sinc_ServerToLocal_ActualizaFecha(pTabla, pEmp_id, pSuc_id, pCaja_id, pFecha) = True Then
+                Dim lSincBD As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
+                If lSincBD.Sinc_ServerToLocal_ActualizaFecha(pTabla, pEmp_id, pSuc_id, pCaja_id, pFecha) = True Then
                     lMsgError = True
                 End If
             End If
@@ -758,9 +758,9 @@ Public Class TSincronizacion
         Dim lDs As DataSet = Nothing
         Try
             If ValidarConexion(pConexion) = True Then
-                Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
-                If lPrecio.Sincronizacion_ServerToLocal_Data(pTabla, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos, pObtenerCantidad) = True Then
-                    lDs = lPrecio.Data
+                Dim lSincBD As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
+                If lSincBD.Sincronizacion_ServerToLocal_Data(pTabla, pEmp_id, pSuc_id, pCaja_id, pBodega_Id, pIntento, pTablaCampos, pObtenerCantidad) = True Then
+                    lDs = lSincBD.Data
                 End If
             End If
         Finally
@@ -796,8 +796,8 @@ Public Class TSincronizacion
 
         Try
             If ValidarConexion(pConexion) = True Then
-                Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
-                If lPrecio.Sincronizacion_ServerToLocal_ActualizaFecha(pTabla, pEmp_id, pSuc_id, pCaja_id, pFecha, pConsecutivo) = True Then
+                Dim lSincBD As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
+                If lSincBD.Sincronizacion_ServerToLocal_ActualizaFecha(pTabla, pEmp_id, pSuc_id, pCaja_id, pFecha, pConsecutivo) = True Then
                     lMsgError = True
                 End If
             End If
@@ -818,8 +818,8 @@ Public Class TSincronizacion
 
         Try
             If ValidarConexion(pConexion) = True Then
-                Dim lPrecio As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
-                If lPrecio.Sincronizacion_ServerToLocal_ActualizaConsecutivo(pTabla, pEmp_id, pSuc_id, pCaja_id, pConsecutivo) = True Then
+                Dim lSincBD As New WELVAVEX.Facturacion.TSincronizacion(_Transaccion.Conexion)
+                If lSincBD.Sincronizacion_ServerToLocal_ActualizaConsecutivo(pTabla, pEmp_id, pSuc_id, pCaja_id, pConsecutivo) = True Then
                     lMsgError = True
                 End If
             End If
