@@ -278,14 +278,14 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New TImagenFS(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Insert() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New TImagenFS(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Insert() Then
+                    MSG_Error = _Table.MSG_Error
                 Else
                     ' For images the reported key is Consecutivo, giving a reply such as
                     ' "ID:5".
-                    MSG_Error = "ID:" & _TableMoneda.Col.Consecutivo
+                    MSG_Error = "ID:" & _Table.Col.Consecutivo
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -361,12 +361,12 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TTipoCliente(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Insert() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TTipoCliente(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Insert() Then
+                    MSG_Error = _Table.MSG_Error
                 Else
-                    MSG_Error = "ID:" & _TableMoneda.Col.Tipo_Id
+                    MSG_Error = "ID:" & _Table.Col.Tipo_Id
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -382,10 +382,10 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TTipoCliente(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Modify() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TTipoCliente(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Modify() Then
+                    MSG_Error = _Table.MSG_Error
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -467,12 +467,12 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Insert() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Insert() Then
+                    MSG_Error = _Table.MSG_Error
                 Else
-                    MSG_Error = "ID:" & _TableMoneda.Col.Cliente_Id
+                    MSG_Error = "ID:" & _Table.Col.Cliente_Id
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -493,10 +493,10 @@ Partial Public Class TCatalogo
         Dim MSG_Error As String = ""
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Modify() Then
-                    MSG_Error = _TableMoneda.MSG_Error
+                Dim _Table As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Modify() Then
+                    MSG_Error = _Table.MSG_Error
                 End If
             Else
                 MSG_Error = "Conexion invalid!"
@@ -726,20 +726,20 @@ Partial Public Class TCatalogo
         Dim MSG_Error As Integer = 0
         Try
             If ValidarConexion(pConexion) Then
-                Dim _TableMoneda As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
-                _TableMoneda.Col = pDatos
-                If Not _TableMoneda.Insert() Then
+                Dim _Table As New WELVAVEX.Catalogos.TCliente(_Transaccion.Conexion)
+                _Table.Col = pDatos
+                If Not _Table.Insert() Then
                     ' When Insert returns False but leaves MSG_Error empty, this is treated as
                     ' success and Cliente_Id from Col is returned.
-                    If _TableMoneda.MSG_Error = "" Then
-                        MSG_Error = _TableMoneda.Col.Cliente_Id
+                    If _Table.MSG_Error = "" Then
+                        MSG_Error = _Table.Col.Cliente_Id
                     Else
                         ' This exception is caught by the Catch below, which turns it into 0.
                         ' The error text never reaches the caller.
-                        Throw New Exception(_TableMoneda.MSG_Error)
+                        Throw New Exception(_Table.MSG_Error)
                     End If
                 Else
-                    MSG_Error = _TableMoneda.Col.Cliente_Id
+                    MSG_Error = _Table.Col.Cliente_Id
                 End If
             End If
         Catch ex As Exception
