@@ -2465,9 +2465,9 @@ Public Class WCFInventario
 
     Function Caja_Numero_Documento(pConexion As String, pEmp_Id As Integer, pSuc_Id As Integer, pCaja_Id As Integer, pUsuario_Id As Integer, pNumero_Anterior As Long, pNumeroDoc_Id As Long) As String Implements IWCFInventario.Caja_Numero_Documento
         Dim Result As String
-        Dim OTFacturacion As New TInventario
+        Dim OTInventario As New TInventario
 
-        Result = OTFacturacion.Caja_Numero_Documento(pConexion, pEmp_Id, pSuc_Id, pCaja_Id, pUsuario_Id, pNumero_Anterior, pNumeroDoc_Id)
+        Result = OTInventario.Caja_Numero_Documento(pConexion, pEmp_Id, pSuc_Id, pCaja_Id, pUsuario_Id, pNumero_Anterior, pNumeroDoc_Id)
 
         Return Result
     End Function
@@ -2485,9 +2485,9 @@ Public Class WCFInventario
 
     Public Function Factura_ReHacer(pConexion As String, pEmp_id As Integer, pTipoDoc_id As Integer, pSuc_id As Integer, pCaja_id As Integer, pFactura_id As Long, pFactura_id_New As Long, pOperacion_id As Long, pCierre_id As Long, pUsuario_id As Long) As String Implements IWCFInventario.Factura_ReHacer
         Dim result As String
-        Dim OTFacturacion As New TInventario
+        Dim OTInventario As New TInventario
 
-        result = OTFacturacion.Factura_ReHacer(pConexion, pEmp_id, pTipoDoc_id, pSuc_id, pCaja_id, pFactura_id, pFactura_id_New, pOperacion_id, pCierre_id, pUsuario_id)
+        result = OTInventario.Factura_ReHacer(pConexion, pEmp_id, pTipoDoc_id, pSuc_id, pCaja_id, pFactura_id, pFactura_id_New, pOperacion_id, pCierre_id, pUsuario_id)
 
         Return result
 
