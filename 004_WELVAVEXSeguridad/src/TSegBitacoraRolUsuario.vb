@@ -112,7 +112,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
             qBitacora.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
             qBitacora.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             ' Descending Consecutivo together with Top keeps the latest entries, not the oldest.
-            qBitacora.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Desc)
+            qBitacora.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Descendente)
             If qBitacora.Open Then
 
                 For Each Rw As DataRow In qBitacora.Data.Rows
@@ -159,7 +159,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
 
             ' The inner join drops entries whose Bit_Usuario_Id has no Seg_Usuario row, so Lista2
             ' can return fewer rows than Lista for the same filters.
-            Dim J As New TJoin(TTipoJoin.INNER_JOIN, "Seg_Usuario", "B", True)
+            Dim J As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "B", True)
             J.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Bit_Usuario_Id"))
 
             ' IsNull turns a NULL change type into an empty string before matching, so it is
@@ -200,7 +200,7 @@ Public Class TSegBitacoraRolUsuario : Inherits WELVAVEX.AccesoTablas.TManagerTab
             qBitacora.Where(New TField("A", "Bit_Tipo"), OperadoresFiltros.Igual, New TValue(pBit_Tipo))
             qBitacora.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
             qBitacora.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
-            qBitacora.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Desc)
+            qBitacora.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Descendente)
             If qBitacora.Open Then
                 If qBitacora.RowCount > 0 Then
 

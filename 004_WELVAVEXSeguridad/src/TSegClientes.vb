@@ -173,9 +173,9 @@ Public Class TSegClientes
                 If Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
-                .OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.Ascendente)
                 If .Open Then
                     _Eof = .RowCount <= 0
                     Clear()
@@ -380,7 +380,7 @@ Public Class TSegClientes
                 .Selected(New TField("Cliente_Id"))
                 .From(New TFrom("Lic_Cliente", True))
                 .Where(New TField("Cliente_Login"), OperadoresFiltros.Igual, New TValue(_Cols._Cliente_login))
-                .Where(New TField("Cliente_Id"), OperadoresFiltros.Distinto, New TValue(_Cols._Cliente_id))
+                .Where(New TField("Cliente_Id"), OperadoresFiltros.Diferente, New TValue(_Cols._Cliente_id))
                 If .Open Then
                     Return .RowCount > 0
                 Else

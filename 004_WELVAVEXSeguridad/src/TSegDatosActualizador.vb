@@ -57,9 +57,9 @@ Public Class TSegDatosActualizador
          update.SetValue("Usuario", New TValue(Col.Usuario))
          update.SetValue("Password", New TValue(Col.Password))
          update.SetValue("Modulo_Fec_Actualizacion", New TValue(Col.Fec_Actualizacion))
-         update.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         update.Where(New TField("Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         update.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
          If update.Execute() Then
             Return True
          Else
@@ -78,9 +78,9 @@ Public Class TSegDatosActualizador
       Try
          Dim del As TDelete = New TDelete(_Transaccion.Conexion)
          del.Table = "Seg_Modulo_DatosActualizador_Sucursal"
-         del.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         del.Where(New TField("Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         del.Where(New TField("Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         del.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         del.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
          If del.Execute Then
             Return True
          Else
@@ -111,9 +111,9 @@ Public Class TSegDatosActualizador
          select1.Selected(New TField("A", "Modulo_Fec_Actualizacion"))
 
          select1.From(New TFrom("Seg_Modulo_DatosActualizador_Sucursal", "A", True))
-         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         select1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         select1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
          If select1.Open Then
             If select1.RowCount > 0 Then
                _Eof = False
@@ -154,9 +154,9 @@ Public Class TSegDatosActualizador
          select1.Selected(New TField("A", "Password"))
          select1.Selected(New TField("A", "Modulo_Fec_Actualizacion"))
          select1.From(New TFrom("Seg_Modulo_DatosActualizador_Sucursal", "A", True))
-         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         select1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         select1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
 
          If select1.Open Then
             _Eof = select1.RowCount <= 0
@@ -183,9 +183,9 @@ Public Class TSegDatosActualizador
          update.Table = "Seg_Modulo_DatosActualizador_Sucursal"
          update.SetValue("Forzar_Actualizacion", New TValue(False))
          update.SetValue("Modulo_Fec_Actualizacion", New TValue(Now()))
-         update.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         update.Where(New TField("Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         update.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
          If update.Execute() Then
             Return True
          Else
@@ -212,7 +212,7 @@ Public Class TSegDatosActualizador
             mSql.From(New TFrom("Seg_Modulo", "A", True))
             mSql.From(New TFrom("Sucursal", "B", True))
             mSql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Diferente, New TValue("1"))
-            mSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_Id))
+            mSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
             If mSql.Open Then
                Dim dr As DataRow
@@ -279,8 +279,8 @@ Public Class TSegDatosActualizador
          select1.Selected(New TField("A", "Password"))
          select1.Selected(New TField("A", "Modulo_Fec_Actualizacion"))
          select1.From(New TFrom("Seg_Modulo_DatosActualizador_Sucursal", "A", True))
-         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
+         select1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         select1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
          If select1.Open Then
             If select1.RowCount > 0 Then
                _Eof = False
@@ -319,8 +319,8 @@ Public Class TSegDatosActualizador
                mSql.From(New TFrom("Seg_Modulo", "A", True))
                mSql.From(New TFrom("Sucursal", "B", True))
                mSql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Diferente, New TValue("1"))
-               mSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_Id))
-               mSql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Suc_id))
+               mSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+               mSql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
 
                If mSql.Open Then
                   Dim dr As DataRow
@@ -377,9 +377,9 @@ Public Class TSegDatosActualizador
          update.Table = "Seg_Modulo_DatosActualizador_Sucursal"
          update.SetValue("Forzar_Actualizacion", New TValue(True))
          update.SetValue("Modulo_Fec_Actualizacion", New TValue(Now()))
-         update.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
-         update.Where(New TField("Suc_id"), OperadoresFiltros.Iguales, New TValue(Col.Suc_id))
-         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Iguales, New TValue(Col.Modulo_Id))
+         update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+         update.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Col.Suc_id))
+         update.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(Col.Modulo_Id))
          If update.Execute() Then
             Return True
          Else
@@ -416,9 +416,9 @@ Public Class TSegDatosActualizador
       Dim mSql As TQuery = New TQuery(_Transaccion.Conexion)
       mSql.Selected(New TMax(New TField("A", " Modulo_Id"), "Maximo"))
       mSql.From(New TFrom("Seg_Modulo_DatosActualizador_Sucursal", "A", True))
-      mSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_Id))
-      mSql.Where(New TField("A", "Suc_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Suc_id))
-      mSql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Modulo_Id))
+      mSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      mSql.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+      mSql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
       If mSql.Open() Then
          If IsDBNull(mSql.Data.Rows(0).Item("Maximo")) Then
             Return 1
@@ -435,7 +435,7 @@ Public Class TSegDatosActualizador
       Try
          Dim del As TDelete = New TDelete(_Transaccion.Conexion)
          del.Table = "Seg_Modulo_DatosActualizador_Sucursal"
-         del.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(Col.Emp_Id))
+         del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
          If del.Execute Then
             Return True
          Else
@@ -454,8 +454,8 @@ Public Class TSegDatosActualizador
       Try
          Dim del As TDelete = New TDelete(_Transaccion.Conexion)
          del.Table = "Seg_Modulo_DatosActualizador_Sucursal"
-         del.Where(New TField("Emp_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_Id))
-         del.Where(New TField("Suc_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Suc_id))
+         del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+         del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
          If del.Execute Then
             Return True
          Else

@@ -158,7 +158,7 @@ Namespace WELVAVEX.Seguridad
                 sql.Selected(New TField("A", "Tipo_Licencia", "TipoLicencia"))
                 sql.From(New TFrom("Lic_Grupo", "A", True))
                 ' Rows with Grupo_Id 0 or below are never listed.
-                sql.Where(New TField("A", "Grupo_Id"), OperadoresFiltros.MAYOR_QUE, New TValue(0))
+                sql.Where(New TField("A", "Grupo_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
 
                 ' Filter types other than CodigoInterno and Nombre add no filter and list every
@@ -290,7 +290,7 @@ Namespace WELVAVEX.Seguridad
             Dim Dta As New DataTable
             Try
 
-                Dim JGrupo As New TJoin(TTipoJoin.INNER_JOIN, "Lic_Grupo", "G", True)
+                Dim JGrupo As New TJoin(TTipoJoin.Inner, "Lic_Grupo", "G", True)
                 JGrupo.Where(New TField("S", "Sistema_id"), Nothing, New TField("G", "Sistema_id"))
 
                 Dim sql As New TQuery(_Transaccion.Conexion)

@@ -153,7 +153,7 @@ Namespace WELVAVEX.Seguridad
 
                 objsql.From(New TFrom("Seg_Horario", "A", True))
 
-                objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 If Param.TipoFiltro = TParam.Id Then
                     objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
@@ -220,7 +220,7 @@ Namespace WELVAVEX.Seguridad
                 objsql.Selected(New TField("A", "Horario_ID", "Id"))
                 objsql.Selected(New TField("A", "Horario_Nombre", "Nombre"))
                 objsql.From(New TFrom("Seg_Horario", "A", True))
-                objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 If Param.TipoFiltro = TParam.Id Then
                     objsql.Where(New TField("A", "Horario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))

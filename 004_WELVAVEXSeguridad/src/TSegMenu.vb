@@ -1548,7 +1548,7 @@ Public Class TSegMenu
             Dim pStore As New TStoreProcedure(_Transaccion.Conexion)
             With pStore
                 .SpName = "Seg_Heredar_Permisos_Rol"
-                .Param(New TValue(pRol_Id), TTipoParamSP.InParam)
+                .Param(New TValue(pRol_Id), TTipoParamSP.Input)
                 If Not .Execute Then
                     Save_Msg(Me, .MSG_Error, "Verificar_Herencia_Menu_x_Rol")
                     _MsgError = .MSG_Error

@@ -146,8 +146,8 @@ Public Class TSegMenuFavoritos
             s.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
             s.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
             s.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            s.OrdenBy("A", "Menu_Grupo", TipoOrden.ASC)
-            s.OrdenBy("A", "Menu_Id", TipoOrden.ASC)
+            s.OrdenBy("A", "Menu_Grupo", TipoOrden.Ascendente)
+            s.OrdenBy("A", "Menu_Id", TipoOrden.Ascendente)
             If s.Open Then
                 ' An empty result still returns True, and callers check _Eof to see whether any
                 ' rows came back.
@@ -182,9 +182,9 @@ Public Class TSegMenuFavoritos
             s.From(New TFrom("Seg_Menu_Favoritos", "A", True))
             s.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
             s.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
-            s.OrdenBy("A", "Menu_Grupo", TipoOrden.ASC)
+            s.OrdenBy("A", "Menu_Grupo", TipoOrden.Ascendente)
             ' Ordered by group and then menu name, while List orders by group and then Menu_Id.
-            s.OrdenBy("A", "Menu_Nombre", TipoOrden.ASC)
+            s.OrdenBy("A", "Menu_Nombre", TipoOrden.Ascendente)
             If s.Open Then
                 _Eof = s.RowCount <= 0
                 Clear()

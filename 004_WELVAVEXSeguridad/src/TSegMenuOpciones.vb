@@ -331,7 +331,7 @@ Namespace WELVAVEX.Seguridad
                 ' would also read as 0.
                 Dim Case1 As New TCase(New TIsNull(New TField("C", "Rol_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
-                Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Rol", "C", True)
+                Dim wJoin As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Rol", "C", True)
                 wJoin.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TValue(pRol_Id))
                 wJoin.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
                 wJoin.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
@@ -381,7 +381,7 @@ Namespace WELVAVEX.Seguridad
         End Function
         Public Function List_ConPermisos_x_Rol(ByVal pModulo_Id As Integer, ByVal pMenu_Id As Integer, ByVal pUsuarioID As Integer) As Boolean
             Try
-                Dim wJoin As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones_x_Usuario", "B", True)
+                Dim wJoin As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones_x_Usuario", "B", True)
                 wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
                 wJoin.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Igual, New TField("A", "Opcion_Id"))
                 wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
@@ -418,7 +418,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 ' This is a left join, so an option whose menu has no Seg_Menu row still appears,
                 ' with PadreID and Nombre null.
-                Dim Join As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu", "B", True)
+                Dim Join As New TJoin(TTipoJoin.Left, "Seg_Menu", "B", True)
                 Join.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
                 Join.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
@@ -461,19 +461,19 @@ Namespace WELVAVEX.Seguridad
             Dim MiTabla As New DataTable
             Try
                 ''Join con la tabla seg_usuario_x_rol
-                Dim wJoin As New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario_x_Rol", "B", True)
+                Dim wJoin As New TJoin(TTipoJoin.Inner, "Seg_Usuario_x_Rol", "B", True)
                 wJoin.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
                 ''Join con la tabla seg_Rol
-                Dim wJoin2 As New TJoin(TTipoJoin.InnerJoin, "Seg_Rol", "C", True)
+                Dim wJoin2 As New TJoin(TTipoJoin.Inner, "Seg_Rol", "C", True)
                 wJoin2.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("C", "Rol_Id"))
 
                 ''Join con la tabla seg_Menu_Opciones_x_Usuario
-                Dim wJoin3 As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
+                Dim wJoin3 As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones_x_Usuario", "D", True)
                 wJoin3.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("D", "Usuario_Id"))
 
                 ''Join con la tabla seg_Menu_Opciones
-                Dim wJoin4 As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones", "E", True)
+                Dim wJoin4 As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones", "E", True)
                 wJoin4.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("E", "Modulo_Id"))
                 wJoin4.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("E", "Menu_Id"))
                 wJoin4.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("E", "Opcion_Id"))
@@ -520,7 +520,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim Case1 As New TCase(New TIsNull(New TField("D", "Usuario_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
-                Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
+                Dim wJoin As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Usuario", "D", True)
                 wJoin.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
                 wJoin.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("C", "Modulo_Id"))
                 wJoin.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("C", "Menu_Id"))
@@ -576,7 +576,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim Case1 As New TCase(New TIsNull(New TField("D", "Usuario_Id"), New TValue(0)), New TValue(1), "TienePermiso")
                 Case1.AddWhen(New TValue(0), New TValue(0))
-                Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "D", True)
+                Dim wJoin As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Usuario", "D", True)
                 wJoin.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
                 wJoin.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("C", "Modulo_Id"))
                 wJoin.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("C", "Menu_Id"))
@@ -1187,7 +1187,7 @@ Namespace WELVAVEX.Seguridad
         ''' </summary>
         Public Function ListaOpcionesValidar() As Boolean
             Try
-                Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones", "B", True)
+                Dim wJoin As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones", "B", True)
                 wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
                 wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
@@ -1226,7 +1226,7 @@ Namespace WELVAVEX.Seguridad
                 ' The Opcion_Id > 0 filter below sits in the WHERE clause, not in the join. Menus
                 ' without options (null Opcion_Id) are therefore dropped too, and this left join
                 ' yields only matched rows.
-                Dim wJoin As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones", "B", True)
+                Dim wJoin As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones", "B", True)
                 wJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
                 wJoin.Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
@@ -1244,7 +1244,7 @@ Namespace WELVAVEX.Seguridad
                 Comando.From(wJoin)
                 Comando.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
                 'Muestra todo, para Acceso no puede haber opcion 0
-                Comando.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.mayorQue, New TValue(0))
+                Comando.Where(New TField("B", "Opcion_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
                 Comando.OrdenBy("A", "Menu_Padre")
                 Comando.OrdenBy("A", "Menu_Orden")
@@ -1586,7 +1586,7 @@ Namespace WELVAVEX.Seguridad
                 Dim spRep As New TStoreProcedure(_Transaccion.Conexion)
 
                 spRep.SpName = "Seg_Heredar_Permisos_Rol"
-                spRep.Param(New TValue(pRol_Id), TTipoParamSP.Default)
+                spRep.Param(New TValue(pRol_Id), TTipoParamSP.Input)
                 If Not spRep.Execute Then
                     Save_Msg(Me, spRep.MSG_Error, "Verificar_Herencia_Menu_x_Rol")
                     _MsgError = spRep.MSG_Error
@@ -1612,12 +1612,12 @@ Namespace WELVAVEX.Seguridad
                 Dim spRep As New TStoreProcedure(_Transaccion.Conexion)
 
                 spRep.SpName = "P_Hereda_Seg_Menu_Opciones"
-                spRep.Param(New TValue(0), TTipoParamSP.Default)
-                spRep.Param(New TValue(pRol_Id), TTipoParamSP.Default)
-                spRep.Param(New TValue(pModulo_Id), TTipoParamSP.Default)
-                spRep.Param(New TValue(0), TTipoParamSP.Default)
-                spRep.Param(New TValue(0), TTipoParamSP.Default)
-                spRep.Param(New TValue("heredar"), TTipoParamSP.Default)
+                spRep.Param(New TValue(0), TTipoParamSP.Input)
+                spRep.Param(New TValue(pRol_Id), TTipoParamSP.Input)
+                spRep.Param(New TValue(pModulo_Id), TTipoParamSP.Input)
+                spRep.Param(New TValue(0), TTipoParamSP.Input)
+                spRep.Param(New TValue(0), TTipoParamSP.Input)
+                spRep.Param(New TValue("heredar"), TTipoParamSP.Input)
 
                 If Not spRep.Execute Then
                     Throw New Exception(spRep.MSG_Error)

@@ -62,10 +62,10 @@ Public Class TSegMenuOpcionesXRol
             Dim Sql As New TDelete(Me._Transaccion.Conexion)
             Sql.Table = "seg_menu_opciones_x_rol"
             ' Only rows matching all four ids are deleted.
-            Sql.Where(New TField("Modulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Modulo_Id))
-            Sql.Where(New TField("Menu_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Menu_Id))
-            Sql.Where(New TField("Opcion_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Opcion_Id))
-            Sql.Where(New TField("Rol_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Rol_Id))
+            Sql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Sql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Sql.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Sql.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             If Sql.Execute Then
                 Return True
@@ -90,10 +90,10 @@ Public Class TSegMenuOpcionesXRol
             Sql.Selected(New TField("A", "Opcion_Id"))
             Sql.Selected(New TField("A", "Rol_Id"))
             Sql.From(New TFrom("seg_menu_opciones_x_rol", "A"))
-            Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Modulo_Id))
-            Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Menu_Id))
-            Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Opcion_Id))
-            Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Rol_Id))
+            Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             ' Both a failed query and an empty result return False. Only a failure is logged; an
             ' empty result leaves "No hay datos" in the message and clears Col.
@@ -132,10 +132,10 @@ Public Class TSegMenuOpcionesXRol
             Sql.Selected(New TField("A", "Opcion_Id"))
             Sql.Selected(New TField("A", "Rol_Id"))
             Sql.From(New TFrom("seg_menu_opciones_x_rol", "A", True))
-            If _Cols.Modulo_Id <> 0 Then Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Modulo_Id))
-            If _Cols.Menu_Id <> 0 Then Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Menu_Id))
-            If _Cols.Opcion_Id <> 0 Then Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Opcion_Id))
-            If _Cols.Rol_Id <> 0 Then Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Rol_Id))
+            If _Cols.Modulo_Id <> 0 Then Sql.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            If _Cols.Menu_Id <> 0 Then Sql.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            If _Cols.Opcion_Id <> 0 Then Sql.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            If _Cols.Rol_Id <> 0 Then Sql.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             If Sql.Open Then
                 ' Returns True even when no rows match, so callers must check Eof. Col is reset

@@ -61,10 +61,10 @@ Public Class TSegMenuOpcionesXUsuario
         Try
             Dim Comm As New TUpdate(_Transaccion.Conexion)
             Comm.Table = "Seg_menu_Opciones_x_Usuario"
-            Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Modulo_Id))
-            Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Menu_Id))
-            Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Opcion_Id))
-            Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Usuario_Id))
+            Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Comm.Execute Then
                 Return True
             Else
@@ -90,10 +90,10 @@ Public Class TSegMenuOpcionesXUsuario
 
             Dim Comm As New TDelete(_Transaccion.Conexion)
             Comm.Table = "Seg_menu_Opciones_x_Usuario"
-            Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Modulo_Id))
-            Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Menu_Id))
-            Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Opcion_Id))
-            Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Usuario_Id))
+            Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Comm.Execute Then
                 Return True
             Else
@@ -119,10 +119,10 @@ Public Class TSegMenuOpcionesXUsuario
             Comm.Selected(New TField("A", "Usuario_Id"))
 
             Comm.From(New TFrom("Seg_menu_Opciones_x_Usuario", "A", True))
-            Comm.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Modulo_Id))
-            Comm.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Menu_Id))
-            Comm.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Opcion_Id))
-            Comm.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Usuario_Id))
+            Comm.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Comm.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Comm.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Comm.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Comm.Open Then
                 ' When rows are found, the first row is copied into Col. Otherwise Col is reset,
                 ' _Eof is set and False is returned with "No hay datos".
@@ -160,10 +160,10 @@ Public Class TSegMenuOpcionesXUsuario
             Comm.Selected(New TField("A", "Usuario_Id"))
 
             Comm.From(New TFrom("Seg_menu_Opciones_x_Usuario", "A", True))
-            Comm.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Modulo_Id))
-            Comm.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Menu_Id))
-            Comm.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Opcion_Id))
-            Comm.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(_Cols.Usuario_Id))
+            Comm.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Comm.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Comm.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
+            Comm.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Comm.Open Then
                 ' Unlike ListKey, List returns True even when nothing matches. Only _Eof tells the
                 ' caller the result was empty.
@@ -215,10 +215,10 @@ Public Class TSegMenuOpcionesXUsuario
             Else
                 Dim Comm As New TDelete(_Transaccion.Conexion)
                 Comm.Table = "Seg_Menu_Opciones_x_Usuario"
-                Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(pModuloId))
-                Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(pMenuID))
-                Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Self_Igual, New TValue(pOpcionID))
-                Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(pUsuarioID))
+                Comm.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModuloId))
+                Comm.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuID))
+                Comm.Where(New TField("Opcion_Id"), OperadoresFiltros.Igual, New TValue(pOpcionID))
+                Comm.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuarioID))
                 If Not Comm.Execute Then
                     Comm.Clear()
                     Throw New Exception(_MsgError)
@@ -242,14 +242,14 @@ Public Class TSegMenuOpcionesXUsuario
     Public Function ListKey_PickingWeb(ByVal pMenu_Nombre As String, ByVal pOpcion_Nombre As String, ByVal pModulo_Id As Integer, ByVal pUsuario_Id As Integer) As System.Data.DataTable
         Dim ldt_response As New DataTable
         Try
-            Dim Joins As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu_Opciones_x_Usuario", "OU", True)
-            Joins.Where(New TField("OU", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Modulo_Id"))
-            Joins.Where(New TField("OU", "Menu_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Menu_Id"))
-            Joins.Where(New TField("OU", "Opcion_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Opcion_Id"))
-            Joins.Where(New TField("OU", "Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(pUsuario_Id))
-            Dim Join As New TJoin(TTipoJoin.InnerJoin, "Seg_Menu", "M", True)
-            Join.Where(New TField("M", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Modulo_Id"))
-            Join.Where(New TField("M", "Menu_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Menu_Id"))
+            Dim Joins As New TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones_x_Usuario", "OU", True)
+            Joins.Where(New TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, New TField("MO", "Modulo_Id"))
+            Joins.Where(New TField("OU", "Menu_Id"), OperadoresFiltros.Igual, New TField("MO", "Menu_Id"))
+            Joins.Where(New TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, New TField("MO", "Opcion_Id"))
+            Joins.Where(New TField("OU", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
+            Dim Join As New TJoin(TTipoJoin.Inner, "Seg_Menu", "M", True)
+            Join.Where(New TField("M", "Modulo_Id"), OperadoresFiltros.Igual, New TField("MO", "Modulo_Id"))
+            Join.Where(New TField("M", "Menu_Id"), OperadoresFiltros.Igual, New TField("MO", "Menu_Id"))
             Dim Comm As New TQuery(_Transaccion.Conexion)
             Comm.Selected(New TField("MO", "Modulo_Id"))
             Comm.Selected(New TField("MO", "Menu_Id"))
@@ -261,9 +261,9 @@ Public Class TSegMenuOpcionesXUsuario
             Comm.From(New TFrom("Seg_Menu_Opciones", "MO", True))
             Comm.From(Joins)
             Comm.From(Join)
-            Comm.Where(New TField("MO", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(pModulo_Id))
-            Comm.Where(New TField("MO", "Opcion_Nombre"), OperadoresFiltros.Self_Like, New TConjunto(pOpcion_Nombre))
-            Comm.Where(New TField("M", "Menu_Nombre"), OperadoresFiltros.Self_Like, New TConjunto(pMenu_Nombre))
+            Comm.Where(New TField("MO", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
+            Comm.Where(New TField("MO", "Opcion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pOpcion_Nombre))
+            Comm.Where(New TField("M", "Menu_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pMenu_Nombre))
             If Comm.Open Then
                 ' As in Lista, no match yields an empty table without columns rather than an
                 ' error.
@@ -291,7 +291,7 @@ Public Class TSegMenuOpcionesXUsuario
             Comm.Selected(New TField("MO", "Opcion_Nombre"))
             Comm.Selected(New TField("MO", "Opcion_Url"))
             Comm.From(New TFrom("Seg_Menu_Opciones", "MO", True))
-            Comm.Where(New TField("MO", "Opcion_Id"), OperadoresFiltros._in, New TConjunto(pOpciones))
+            Comm.Where(New TField("MO", "Opcion_Id"), OperadoresFiltros.En, New TConjunto(pOpciones))
             If Not Comm.Open Then
                 Save_Msg(Me, Comm.MSG_Error, "Picking_Obtener_Opciones_Menu")
                 Return Nothing
@@ -312,11 +312,11 @@ Public Class TSegMenuOpcionesXUsuario
             ' A left join with the user filter in the join condition keeps every option of the
             ' menu. Options the user lacks come back with a null Usuario_Id, instead of being
             ' dropped as a Where filter would do.
-            Dim Joins As New TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "OU", True)
-            Joins.Where(New TField("OU", "Modulo_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Modulo_Id"))
-            Joins.Where(New TField("OU", "Menu_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Menu_Id"))
-            Joins.Where(New TField("OU", "Opcion_Id"), OperadoresFiltros.Self_Igual, New TField("MO", "Opcion_Id"))
-            Joins.Where(New TField("OU", "Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(pUsuarioID))
+            Dim Joins As New TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Usuario", "OU", True)
+            Joins.Where(New TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, New TField("MO", "Modulo_Id"))
+            Joins.Where(New TField("OU", "Menu_Id"), OperadoresFiltros.Igual, New TField("MO", "Menu_Id"))
+            Joins.Where(New TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, New TField("MO", "Opcion_Id"))
+            Joins.Where(New TField("OU", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuarioID))
             Dim Comm As New TQuery(_Transaccion.Conexion)
             Comm.Selected(New TField("MO", "Modulo_Id"))
             Comm.Selected(New TField("MO", "Menu_Id"))
@@ -325,7 +325,7 @@ Public Class TSegMenuOpcionesXUsuario
             Comm.Selected(New TField("OU", "Usuario_Id"))
             Comm.From(New TFrom("Seg_Menu_Opciones", "MO", True))
             Comm.From(Joins)
-            Comm.Where(New TField("MO", "Menu_Id"), OperadoresFiltros.Self_Igual, New TValue(pMenuId))
+            Comm.Where(New TField("MO", "Menu_Id"), OperadoresFiltros.Igual, New TValue(pMenuId))
             If Comm.Open Then
                 ' On failure or no rows, the result is a new DataTable with no columns. Callers
                 ' must check Rows.Count before reading columns.
@@ -353,9 +353,9 @@ Public Class TSegMenuOpcionesXUsuario
             Dim objDelete As New TDelete(_Transaccion.Conexion)
             objDelete.Table = "Seg_Menu_x_Usuario"
             For Each item As DataRow In dt.Rows
-                objDelete.Where(New TField("Modulo_Id"), OperadoresFiltros.Self_Igual, New TValue(item.Item("Modulo_Id")))
-                objDelete.Where(New TField("Rol_Id"), OperadoresFiltros.Self_Igual, New TValue(item.Item("Rol_Id")))
-                objDelete.Where(New TField("Usuario_Id"), OperadoresFiltros.Self_Igual, New TValue(item.Item("Usuario_Id")))
+                objDelete.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(item.Item("Modulo_Id")))
+                objDelete.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(item.Item("Rol_Id")))
+                objDelete.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(item.Item("Usuario_Id")))
                 If Not objDelete.Execute Then
                     _MsgError = objDelete.MSG_Error
                     objDelete.Clear()

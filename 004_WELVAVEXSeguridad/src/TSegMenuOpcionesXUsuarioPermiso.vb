@@ -263,16 +263,16 @@ Public Class TSegMenuOpcionesXUsuarioPermiso
 
             ' Left outer joins keep a request even when its module, menu, option or user is
             ' missing from the lookup tables. The joined name column then comes back as DBNull.
-            Dim TModulo As New TJoin(TTipoJoin.IzquierdaExterno, "[Seg_Modulo]", "B", True)
+            Dim TModulo As New TJoin(TTipoJoin.Left, "[Seg_Modulo]", "B", True)
             TModulo.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
-            Dim TMenu As New TJoin(TTipoJoin.IzquierdaExterno, "[Seg_Menu]", "C", True)
+            Dim TMenu As New TJoin(TTipoJoin.Left, "[Seg_Menu]", "C", True)
             TMenu.Where(New TField("C", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
             TMenu.Where(New TField("C", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
-            Dim Topcion As New TJoin(TTipoJoin.IzquierdaExterno, "[Seg_Menu_Opciones]", "D", True)
+            Dim Topcion As New TJoin(TTipoJoin.Left, "[Seg_Menu_Opciones]", "D", True)
             Topcion.Where(New TField("D", "Modulo_Id"), OperadoresFiltros.Igual, New TField("A", "Modulo_Id"))
             Topcion.Where(New TField("D", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
             Topcion.Where(New TField("D", "Opcion_Id"), OperadoresFiltros.Igual, New TField("A", "Opcion_Id"))
-            Dim TUsuario As New TJoin(TTipoJoin.IzquierdaExterno, "[Seg_Usuario]", "E", True)
+            Dim TUsuario As New TJoin(TTipoJoin.Left, "[Seg_Usuario]", "E", True)
             TUsuario.Where(New TField("E", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
             Dim Sql As New TQuery(_Transaccion.Conexion)

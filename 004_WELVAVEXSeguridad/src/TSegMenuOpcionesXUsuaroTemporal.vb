@@ -302,7 +302,7 @@ Public Class TSegMenuOpcionesXUsuaroTemporal
             ySql.Where(New WELVAVEX.AccesoDatos.TField("A", "Opcion_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue("PE"))
             ' Results come with the highest Consecutivo first. For example, requests 12, 15 and 9
             ' come back as 15, 12, 9.
-            ySql.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Consecutivo"), WELVAVEX.AccesoDatos.TipoOrden.Desc)
+            ySql.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Consecutivo"), WELVAVEX.AccesoDatos.TipoOrden.Descendente)
             If ySql.Open Then
                 For Each y As DataRow In ySql.Data.Rows
 

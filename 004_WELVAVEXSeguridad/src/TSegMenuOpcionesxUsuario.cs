@@ -310,7 +310,7 @@ namespace WELVAVEX.Seguridad
 			{
 				// This is an inner join, so only options of the menu that the user has been
 				// granted come back; options without a grant row are left out.
-				var J1 = new TJoin(TTipoJoin.join, "Seg_Menu_Opciones_x_Usuario", "OU");
+				var J1 = new TJoin(TTipoJoin.Inner, "Seg_Menu_Opciones_x_Usuario", "OU");
 				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
 				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
 				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, new TField("MO", "Opcion_Id"));
@@ -370,13 +370,13 @@ namespace WELVAVEX.Seguridad
 			{
 				// These are left joins, so every option of the module is a candidate even when the
 				// user has no grant row for it or its menu row is missing.
-				var J1 = new TJoin(TTipoJoin.LeftJoin, "Seg_Menu_Opciones_x_Usuario", "OU");
+				var J1 = new TJoin(TTipoJoin.Left, "Seg_Menu_Opciones_x_Usuario", "OU");
 				J1.Where(new TField("OU", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
 				J1.Where(new TField("OU", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
 				J1.Where(new TField("OU", "Opcion_Id"), OperadoresFiltros.Igual, new TField("MO", "Opcion_Id"));
 				J1.Where(new TField("OU", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pUsuario_Id));
 
-				var J2 = new TJoin(TTipoJoin.LeftJoin, "Seg_Menu", "M");
+				var J2 = new TJoin(TTipoJoin.Left, "Seg_Menu", "M");
 				J2.Where(new TField("M", "Modulo_Id"), OperadoresFiltros.Igual, new TField("MO", "Modulo_Id"));
 				J2.Where(new TField("M", "Menu_Id"), OperadoresFiltros.Igual, new TField("MO", "Menu_Id"));
 
@@ -395,8 +395,8 @@ namespace WELVAVEX.Seguridad
 
 		        Qy.Where(new TField("MO", "Modulo_Id"), OperadoresFiltros.Igual, new TValue(pModulo_Id));
                 // The name filters use like, so the values passed in are matched as patterns.
-                Qy.Where(new TField("MO", "Opcion_Nombre"), OperadoresFiltros.like, new TConjunto(pOpcion_Nombre));
-                Qy.Where(new TField("M", "Menu_Nombre"), OperadoresFiltros.like, new TConjunto(pMenu_Nombre));
+                Qy.Where(new TField("MO", "Opcion_Nombre"), OperadoresFiltros.Parecido, new TConjunto(pOpcion_Nombre));
+                Qy.Where(new TField("M", "Menu_Nombre"), OperadoresFiltros.Parecido, new TConjunto(pMenu_Nombre));
                 Qy.Where(new TField("OU","usuario_id"), OperadoresFiltros.Igual, new TValue(pUsuario_Id));
 
 		        if (Qy.Open())

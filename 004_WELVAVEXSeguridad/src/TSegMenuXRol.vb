@@ -69,9 +69,9 @@ Public Class TSegMenuXRol : Inherits TManagerTable
             DEL.Table = "Seg_Menu_x_Rol"
             ' All three keys filter the delete, so only that exact grant is removed; other roles
             ' holding the same menu keep it.
-            DEL.Where(New TField("Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            DEL.Where(New TField("Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            DEL.Where(New TField("Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
+            DEL.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            DEL.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            DEL.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             If CType(DEL, WELVAVEX.AccesoDatos.TModify).Execute() Then
                 Remove = True
@@ -100,9 +100,9 @@ Public Class TSegMenuXRol : Inherits TManagerTable
             Q.Selected(New TField("A", "Rol_Id"))
             Q.From(New TFrom("Seg_Menu_x_Rol", "A", True))
 
-            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
+            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             If Q.Open Then
                 If Q.RowCount > 0 Then
@@ -144,9 +144,9 @@ Public Class TSegMenuXRol : Inherits TManagerTable
             Q.From(New TFrom("Seg_Menu_x_Rol", "A", True))
 
 
-            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
+            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
 
             If Q.Open Then
                 _Eof = Not (Q.RowCount > 0)

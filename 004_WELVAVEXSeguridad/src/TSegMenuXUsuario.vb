@@ -69,10 +69,10 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
             DEL.Table = "Seg_Menu_x_Usuario"
             ' All four keys filter the delete. The same user and menu granted under another Rol_Id
             ' is a separate row and stays.
-            DEL.Where(New TField("Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            DEL.Where(New TField("Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            DEL.Where(New TField("Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
-            DEL.Where(New TField("Usuario_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Usuario_Id))
+            DEL.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            DEL.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            DEL.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
+            DEL.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
             If CType(DEL, WELVAVEX.AccesoDatos.TModify).Execute() Then
                 Remove = True
@@ -101,10 +101,10 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
             Q.Selected(New TField("A", "Usuario_Id"))
             Q.From(New TFrom("Seg_Menu_x_Usuario", "A", True))
 
-            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
-            Q.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Usuario_Id))
+            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
+            Q.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
             If Q.Open Then
                 If Q.RowCount > 0 Then
@@ -147,10 +147,10 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
             Q.From(New TFrom("Seg_Menu_x_Usuario", "A", True))
 
 
-            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Modulo_Id))
-            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Menu_Id))
-            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Rol_Id))
-            Q.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.iIgual, New TValue(_Cols.Usuario_Id))
+            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
+            Q.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
+            Q.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Rol_Id))
+            Q.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
             If Q.Open Then
                 _Eof = Not (Q.RowCount > 0)
@@ -183,10 +183,10 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
         Try
             ' Matching Modulo_Id as well as Menu_Id keeps grants from other modules out. A menu
             ' granted to the user under more than one Rol_Id yields one row per grant.
-            Dim q1 As New TJoin(TTipoJoin.iJOIN, "Seg_Menu_x_Usuario", "B", True)
-            q1.Where(New TField("A", "Menu_Id"), OperadoresFiltros.iIgual, New TField("B", "Menu_Id"))
-            q1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TField("B", "Modulo_Id"))
-            q1.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.iIgual, New TValue(pUsuarioID))
+            Dim q1 As New TJoin(TTipoJoin.Inner, "Seg_Menu_x_Usuario", "B", True)
+            q1.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TField("B", "Menu_Id"))
+            q1.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TField("B", "Modulo_Id"))
+            q1.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuarioID))
 
             Dim Q As New TQuery(_Transaccion.Conexion)
             Q.Selected(New TField("A", "Menu_Id", "ID"))
@@ -197,7 +197,7 @@ Public Class TSegMenuXUsuario : Inherits TManagerTable
 
             Q.From(New TFrom("Seg_Menu", "A", True))
             Q.From(q1)
-            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.iIgual, New TValue(pModulo_Id))
+            Q.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(pModulo_Id))
 
 
             If Q.Open Then

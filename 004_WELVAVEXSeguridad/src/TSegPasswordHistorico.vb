@@ -73,8 +73,8 @@ Public Class TSegPasswordHistorico
             Sql.SetValue("Historia_Fecha_Cambio", New TValue(_Cols.Fecha_Cambio))
             ' Historia_Id repeats across users, so a row is identified only by the pair
             ' Historia_Id and Usuario_Id.
-            Sql.Where(New TField("Historia_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Historia_Id))
-            Sql.Where(New TField("Usuario_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Usuario_Id))
+            Sql.Where(New TField("Historia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Historia_Id))
+            Sql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Sql.Execute Then
                 Return True
             Else
@@ -94,8 +94,8 @@ Public Class TSegPasswordHistorico
         Try
             Sql = New TDelete(_Transaccion.Conexion)
             Sql.Table = "Seg_Password_Historico"
-            Sql.Where(New TField("Historia_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Historia_Id))
-            Sql.Where(New TField("Usuario_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Usuario_Id))
+            Sql.Where(New TField("Historia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Historia_Id))
+            Sql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Sql.Execute Then
                 Return True
             Else
@@ -119,8 +119,8 @@ Public Class TSegPasswordHistorico
             Sql.Selected(New TField("A", "Historia_Password"))
             Sql.Selected(New TField("A", "Historia_Fecha_Cambio"))
             Sql.From(New TFrom("Seg_Password_Historico", "A", True))
-            Sql.Where(New TField("A", "Historia_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Historia_Id))
-            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Usuario_Id))
+            Sql.Where(New TField("A", "Historia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Historia_Id))
+            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Sql.Open Then
                 ' Only the first row is copied into Col. With no rows, Col is reset and False is
                 ' returned with a message.
@@ -158,8 +158,8 @@ Public Class TSegPasswordHistorico
             Sql.Selected(New TField("A", "Historia_Password"))
             Sql.Selected(New TField("A", "Historia_Fecha_Cambio"))
             Sql.From(New TFrom("Seg_Password_Historico", "A", True))
-            Sql.Where(New TField("A", "Historia_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Historia_Id))
-            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Usuario_Id))
+            Sql.Where(New TField("A", "Historia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Historia_Id))
+            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
             If Sql.Open Then
                 ' Returns True even with zero rows. Callers must check Eof to detect an empty
                 ' result. Col is reset rather than loaded from any row.
@@ -203,7 +203,7 @@ Public Class TSegPasswordHistorico
         Dim Sql As New TQuery(_Transaccion.Conexion)
         Sql.Selected(New TMax(New TField("A", "Historia_Id"), "Maximo"))
         Sql.From(New TFrom("Seg_Password_Historico", "A", True))
-        Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Usuario_Id))
+        Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
         If Sql.Open Then
             If IsDBNull(Sql.Data.Rows(0)("Maximo")) Then
                 Return 1

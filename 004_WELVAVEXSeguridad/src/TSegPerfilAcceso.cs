@@ -58,15 +58,15 @@ namespace WELVAVEX.Seguridad
 
                 if (pid > 0)
                 {
-                    QBusqueda.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pid));
+                    QBusqueda.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pid));
                 }
 
                 if (pDescripcion != "")
                 {
-                    QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.was_equal_that, new TValue(pDescripcion));
+                    QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.Igual, new TValue(pDescripcion));
                 }
 
-                QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascending);
+                QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascendente);
 
                 if (QBusqueda.Open())
                 {
@@ -110,15 +110,15 @@ namespace WELVAVEX.Seguridad
 
             if (pid > 0)
             {
-                QBusqueda.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pid));
+                QBusqueda.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pid));
             }
 
             if (pDescripcion != "")
             {
-                QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.was_equal_that, new TValue(pDescripcion));
+                QBusqueda.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.Igual, new TValue(pDescripcion));
             }
 
-            QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascending);
+            QBusqueda.OrdenBy(new TField("PerfilAcceso_ID"), TipoOrden.Ascendente);
 
             if (QBusqueda.Open())
             {
@@ -185,7 +185,7 @@ namespace WELVAVEX.Seguridad
             QUpdate.SetValue("PerfilAcceso_Activo", new TValue(pActivo));
             QUpdate.SetValue("Usuario_Modifica", new TValue(pUsuario_Modifica));
             QUpdate.SetValue("PerfilAcceso_Fecha_Modifica", new TGetDate());
-            QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
+            QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pId));
 
             if (QUpdate.Execute())
             {
@@ -208,10 +208,10 @@ namespace WELVAVEX.Seguridad
 
             if (pId > 0)
             {
-                _Query.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.different, new TValue(pId));
+                _Query.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Diferente, new TValue(pId));
             }
 
-            _Query.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.was_equal_that, new TValue(pDescripcion));
+            _Query.Where(new TField("PerfilAcceso_Descripcion"), OperadoresFiltros.Igual, new TValue(pDescripcion));
 
             if (_Query.Open())
             {
@@ -248,7 +248,7 @@ namespace WELVAVEX.Seguridad
                 // This update lands on the row that the last step deletes inside the same
                 // transaction.
                 QUpdate.SetValue("Usuario_Modifica", new TValue(pUsuario_Modifica));
-                QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
+                QUpdate.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pId));
 
                 if (QUpdate.Execute())
                 {
@@ -262,7 +262,7 @@ namespace WELVAVEX.Seguridad
 
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_MenuOpcionesXPerfil";
-                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pId));
 
                 if (_Delete.Execute())
                 {
@@ -278,7 +278,7 @@ namespace WELVAVEX.Seguridad
                 // carry over to the next one.
                 _Delete.Clear();
                 _Delete.Table = "Seg_MenuXPerfil";
-                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pId));
                 if (_Delete.Execute())
                 {
                     Rspta = true;
@@ -291,7 +291,7 @@ namespace WELVAVEX.Seguridad
 
                 _Delete.Clear();
                 _Delete.Table = "Seg_PerfilAcceso";
-                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.was_equal_that, new TValue(pId));
+                _Delete.Where(new TField("PerfilAcceso_ID"), OperadoresFiltros.Igual, new TValue(pId));
 
                 if (_Delete.Execute())
                 {

@@ -164,7 +164,7 @@ Namespace WELVAVEX.Seguridad
                 Qry.From(New TFrom("Seg_Rol", "A"))
                 ' Roles whose Rol_Padre equals Param.Id are left out. An empty result still
                 ' returns True, with _Eof set.
-                Qry.Where(New TField("A", "Rol_Padre"), OperadoresFiltros.Distinto, New TValue(Param.Id))
+                Qry.Where(New TField("A", "Rol_Padre"), OperadoresFiltros.Diferente, New TValue(Param.Id))
                 If Qry.Open() Then
                     _Eof = Qry.RowCount <= 0
                     Clear()
@@ -328,7 +328,7 @@ Namespace WELVAVEX.Seguridad
                 ' Rol_Nivel is compared with Distinto, so every level except pNivel_Padre is
                 ' returned. There is no Clear, so this table is appended after any tables already
                 ' in _Data.
-                Qry.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.Distinto, New TValue(pNivel_Padre))
+                Qry.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.Diferente, New TValue(pNivel_Padre))
                 Qry.OrdenBy("A", "Rol_Padre", TipoOrden.Ascendente)
                 Qry.OrdenBy("A", "Rol_Id", TipoOrden.Ascendente)
                 If Qry.Open Then
@@ -386,7 +386,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim Qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
                 Dim Qr As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "Seg_Empresa_x_Rol", "C", True)
+                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Seg_Empresa_x_Rol", "C", True)
                 J.Where(New TField("C", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
                 Qry.Selected(New TField("B", "Rol_Id"))
@@ -399,7 +399,7 @@ Namespace WELVAVEX.Seguridad
                 ' Qry is opened on its own first, then reused as the derived table TMP inside Qr.
                 ' A failure in either query returns False.
                 If Qry.Open Then
-                    Dim tmp As New TJoin(TTipoJoin.DERIVADO_IZQUIERDA, Qry, "TMP")
+                    Dim tmp As New TJoin(TTipoJoin.Left, Qry, "TMP")
                     tmp.Where(New TField("tmp", "Rol_Id"), OperadoresFiltros.Igual, New TField("A", "Rol_Id"))
 
                     Qr.Selected(New TField("A", "Rol_Id"))
@@ -443,7 +443,7 @@ Namespace WELVAVEX.Seguridad
                 Qry.From(New TFrom("Seg_Rol", "A"))
                 ' All roles whose level differs from Param.Id, ordered by parent and then by name.
                 ' The result is Nothing on failure and an empty list when nothing matches.
-                Qry.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.Distinto, New TValue(Param.Id))
+                Qry.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.Diferente, New TValue(Param.Id))
                 Qry.OrdenBy(New TField("A", "Rol_Padre"), TipoOrden.Ascendente)
                 Qry.OrdenBy(New TField("A", "Rol_Nombre"), TipoOrden.Ascendente)
                 If Qry.Open Then
@@ -572,7 +572,7 @@ Namespace WELVAVEX.Seguridad
         Public Function Devuelve_PorcCambioPrecio(ByVal pUsuario_Id As Integer) As Double
             Dim BP As Double = 0.0
             Try
-                Dim J As New TJoin(TTipoJoin.INNERJOIN, "Seg_Rol", "B", True)
+                Dim J As New TJoin(TTipoJoin.Inner, "Seg_Rol", "B", True)
                 J.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("A", "Rol_Id"))
 
                 Dim Qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -606,7 +606,7 @@ Namespace WELVAVEX.Seguridad
             Try
 
                 Dim Qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "Seg_Usuario_x_Rol", "B", True)
+                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Seg_Usuario_x_Rol", "B", True)
                 J.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
                 Qry.Selected(New TField("A", "Rol_Id"))
@@ -897,7 +897,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 ' Left join from the role's companies to its branches. A company linked to the
                 ' role with no branch for it still yields a row, with Suc_Id NULL.
-                Dim j As New TJoin(TTipoJoin.DERIVADO_IZQUIERDA, "seg_sucursal_x_rol", "B", True)
+                Dim j As New TJoin(TTipoJoin.Left, "seg_sucursal_x_rol", "B", True)
                 j.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 j.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("A", "Rol_Id"))
 
@@ -964,13 +964,13 @@ Namespace WELVAVEX.Seguridad
             Dim dt As New DataTable
             Try
 
-                Dim J01 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "Seg_Usuario_x_Rol", "B", True)
+                Dim J01 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Seg_Usuario_x_Rol", "B", True)
                 J01.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 
-                Dim J02 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "Seg_Rol", "C", True)
+                Dim J02 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Seg_Rol", "C", True)
                 J02.Where(New TField("B", "Rol_Id"), OperadoresFiltros.Igual, New TField("C", "Rol_Id"))
 
-                Dim J03 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "Seg_Sucursal_x_Usuario", "D", True)
+                Dim J03 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "D", True)
                 J03.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("D", "Usuario_Id"))
 
 
@@ -1134,10 +1134,10 @@ Namespace WELVAVEX.Seguridad
                 'Definicion del SP
                 Qry.SpName = "Seg_Actualiza_Localizaciones_Rol_Usuario"
                 'Parametros del SP
-                Qry.Param(New TValue(pTipo_Registro), TTipoParamSP.IN)
-                Qry.Param(New TValue(pTipo_Pantalla), TTipoParamSP.IN)
-                Qry.Param(New TValue(pRol_Id), TTipoParamSP.IN)
-                Qry.Param(New TValue(pUsuario_Id), TTipoParamSP.IN)
+                Qry.Param(New TValue(pTipo_Registro), TTipoParamSP.Input)
+                Qry.Param(New TValue(pTipo_Pantalla), TTipoParamSP.Input)
+                Qry.Param(New TValue(pRol_Id), TTipoParamSP.Input)
+                Qry.Param(New TValue(pUsuario_Id), TTipoParamSP.Input)
 
                 If Not Qry.Execute() Then
                     _MsgError = Qry.MSG_Error
@@ -1155,7 +1155,7 @@ Namespace WELVAVEX.Seguridad
             Try
                 Dim ListaRol As New List(Of TRegSegRol)
                 Dim Qry As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNERJOIN, "seg_menu_X_rol", "B", True)
+                Dim J As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "seg_menu_X_rol", "B", True)
                 J.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
                 J.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
                 Qry.Distinct = True

@@ -48,9 +48,9 @@ namespace WELVAVEX.Seguridad
                 QUpdate.Table = "Seg_Sucursal_x_Usuario";
                 QUpdate.SetValue("SxU_Fec_Actualizacion", new TValue(Cols.Fec_Actualizacion));
 
-                QUpdate.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                QUpdate.Where(new TField("Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                QUpdate.Where(new TField("Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                QUpdate.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
+                QUpdate.Where(new TField("Emp_Id"), OperadoresFiltros.Igual, new TValue(Cols.Emp_Id));
+                QUpdate.Where(new TField("Suc_Id"), OperadoresFiltros.Igual, new TValue(Cols.Suc_Id));
 
                 if (!QUpdate.Execute())
                 {
@@ -79,9 +79,9 @@ namespace WELVAVEX.Seguridad
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_Sucursal_x_Usuario";
 
-                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                _Delete.Where(new TField("Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                _Delete.Where(new TField("Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
+                _Delete.Where(new TField("Emp_Id"), OperadoresFiltros.Igual, new TValue(Cols.Emp_Id));
+                _Delete.Where(new TField("Suc_Id"), OperadoresFiltros.Igual, new TValue(Cols.Suc_Id));
 
                 if (!_Delete.Execute())
                 {
@@ -111,7 +111,7 @@ namespace WELVAVEX.Seguridad
                 TDelete _Delete = new TDelete(_Transaccion.Conexion);
                 _Delete.Table = "Seg_Sucursal_x_Usuario";
 
-                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
+                _Delete.Where(new TField("Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
 
                 if (!_Delete.Execute())
                 {
@@ -147,9 +147,9 @@ namespace WELVAVEX.Seguridad
                 _Query.Selected(new TField("A", "SxU_Fec_Actualizacion"));
                 _Query.From(new TFrom("Seg_Sucursal_x_Usuario", "A", true));
 
-                _Query.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Usuario_Id));
-                _Query.Where(new TField("A", "Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Emp_Id));
-                _Query.Where(new TField("A", "Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(Cols.Suc_Id));
+                _Query.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(Cols.Usuario_Id));
+                _Query.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(Cols.Emp_Id));
+                _Query.Where(new TField("A", "Suc_Id"), OperadoresFiltros.Igual, new TValue(Cols.Suc_Id));
 
                 if (_Query.Open())
                 {
@@ -234,21 +234,21 @@ namespace WELVAVEX.Seguridad
                 QBusqueda.From(new TFrom("Seg_Sucursal_x_Usuario", "A", true));
                 if (pParam.Usuario > 0)
                 {
-                    QBusqueda.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.was_equal_that, new TValue(pParam.Usuario));
+                    QBusqueda.Where(new TField("A", "Usuario_Id"), OperadoresFiltros.Igual, new TValue(pParam.Usuario));
                 }
                 if (pParam.Empresa > 0)
                 {
-                    QBusqueda.Where(new TField("A", "Emp_Id"), OperadoresFiltros.was_equal_that, new TValue(pParam.Empresa));
+                    QBusqueda.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Sucursal > 0)
                 {
-                    QBusqueda.Where(new TField("A", "Suc_Id"), OperadoresFiltros.was_equal_that, new TValue(pParam.Sucursal));
+                    QBusqueda.Where(new TField("A", "Suc_Id"), OperadoresFiltros.Igual, new TValue(pParam.Sucursal));
                 }
                 // Callers must use 1900-01-01 to mean "any date". DateTime.MinValue would become
                 // an equality filter.
                 if (pParam.Fecha != new DateTime(1900, 01, 01))
                 {
-                    QBusqueda.Where(new TField("A", "SxU_Fec_Actualizacion"), OperadoresFiltros.was_equal_that, new TValue(pParam.Fecha));
+                    QBusqueda.Where(new TField("A", "SxU_Fec_Actualizacion"), OperadoresFiltros.Igual, new TValue(pParam.Fecha));
                 }
 
                 if (QBusqueda.Open())

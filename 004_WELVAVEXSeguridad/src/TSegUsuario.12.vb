@@ -190,11 +190,11 @@ Partial Class TSegUsuario
             If pEstatusUsuario <> -1 Then _Q_join_Usuario.Where(New TField("t3", "Usuario_Cuenta_Deshabilitada"), D_E.Igual, New TValue(pEstatusUsuario))
             ' Left join on role 1 only: users holding role 1 get a t4 match and are returned with
             ' Editable 0.
-            Dim _Q_join_Bit_Rol As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario_x_Rol", "t4", True)
+            Dim _Q_join_Bit_Rol As New TJoin(TTipoJoin.Left, "Seg_Usuario_x_Rol", "t4", True)
             _Q_join_Bit_Rol.Where(New TField("t3", "Usuario_Id"), D_E.Igual, New TField("t4", "Usuario_Id"))
             _Q_join_Bit_Rol.Where(New TField("t4", "Rol_Id"), D_E.Igual, New TValue(1))
 
-            Dim _Q_join_Rol As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario_x_Rol", "z", True)
+            Dim _Q_join_Rol As New TJoin(TTipoJoin.Left, "Seg_Usuario_x_Rol", "z", True)
             _Q_join_Rol.Where(New TField("z", "Rol_Id"), D_E.Igual, New TField("r", "Rol_Id"))
 
             Dim _Q_Lista_Roles As TQuery = New TQuery(_Transaccion.Conexion)
@@ -229,7 +229,7 @@ Partial Class TSegUsuario
             _Q_Lista.From(_Q_join_Sub_Max_Bita)
             _Q_Lista.From(_Q_join_Usuario)
             _Q_Lista.From(_Q_join_Bit_Rol)
-            _Q_Lista.OrdenBy("t2", "MaxDate", TipoOrden.Asc)
+            _Q_Lista.OrdenBy("t2", "MaxDate", TipoOrden.Ascendente)
 
             If _Q_Lista.Open Then
                 _Data.Tables.Add(_Q_Lista.Data)
@@ -273,7 +273,7 @@ Partial Class TSegUsuario
             do_Query.Where(New TField("Usuario_Login"), D_E.Igual, New TValue(_Cols.Login))
             ' Excluding the record's own id lets an existing user keep its login; a failed query
             ' returns False, the same as a free login.
-            do_Query.Where(New TField("Usuario_Id"), D_E.Distinto, New TValue(_Cols.Usuario_Id))
+            do_Query.Where(New TField("Usuario_Id"), D_E.Diferente, New TValue(_Cols.Usuario_Id))
             If do_Query.Open Then
                 Return do_Query.RowCount > 0
             Else

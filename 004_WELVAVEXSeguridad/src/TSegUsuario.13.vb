@@ -67,12 +67,12 @@ Partial Public Class TSegUsuario
             .Where(New TField("H", "Horario_id"), OperadoresFiltros.Igual, New TField("U", "Horario_id"))
             .Where(New TField("H", "Horario_id"), OperadoresFiltros.Igual, New TField("D", "Horario_id"))
             .Where(New TField("U", "usuario_id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            .Where(New TField("D", "Horario_dia"), OperadoresFiltros.Igual, New TDatePart(New TField("Getdate()"), PartOfDate.weekday, ""))
+            .Where(New TField("D", "Horario_dia"), OperadoresFiltros.Igual, New TDatePart(New TField("Getdate()"), PartOfDate.DW, ""))
             ' Only the entry hour is compared. For example, an entry hour of 8 matches between
             ' 8:00 and 8:59.
-            .Where(New TDatePart(New TField("D", "Horario_Hora_Entrada"), PartOfDate.HOUR, ""), OperadoresFiltros.Igual, New TValue(Now.Hour))
-            .Where(New TField("H", "Horario_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Now))
-            .Where(New TField("H", "Horario_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Now))
+            .Where(New TDatePart(New TField("D", "Horario_Hora_Entrada"), PartOfDate.HH, ""), OperadoresFiltros.Igual, New TValue(Now.Hour))
+            .Where(New TField("H", "Horario_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            .Where(New TField("H", "Horario_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
         End With
 
         If Qry.Open() Then

@@ -141,7 +141,7 @@ Partial Public Class TSegUsuario
                 oTabla.From(New TFrom("Seg_Password_Historico", "A", True))
                 oTabla.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
                 ' Ascending order puts the oldest entry, the lowest Historia_Id, in row 0.
-                oTabla.OrdenBy("A", "Historia_Id", TipoOrden.Ascending)
+                oTabla.OrdenBy("A", "Historia_Id", TipoOrden.Ascendente)
 
                 If oTabla.Open() = True Then
                     ' Removes only one row per call. For example, with pMaxHisto = 5 and 6 rows
@@ -187,7 +187,7 @@ Partial Public Class TSegUsuario
                 oTabla.Selected(New TField("A", "Historia_Id"))
                 oTabla.From(New TFrom("Seg_Password_Historico", "A", True))
                 oTabla.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-                oTabla.OrdenBy("A", "Historia_Id", TipoOrden.Descending)
+                oTabla.OrdenBy("A", "Historia_Id", TipoOrden.Descendente)
 
                 If oTabla.Open() = True Then
                     If oTabla.RowCount > 0 Then

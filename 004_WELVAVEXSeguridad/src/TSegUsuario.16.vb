@@ -159,12 +159,12 @@ Namespace WELVAVEX.Seguridad
                 Dim Cmd As New TStoreProcedure(_Transaccion.Conexion)
                 Cmd.ResultData = False
                 Cmd.SpName = "P_Actualiza_Seg_Menu_Opciones_x_Usuario"
-                Cmd.Param(New TValue(Col.Usuario_Id), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(Col.Rol_Id), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue("Insertar"), TTipoParamSP.SP_In)
+                Cmd.Param(New TValue(Col.Usuario_Id), TTipoParamSP.Input)
+                Cmd.Param(New TValue(Col.Rol_Id), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue("Insertar"), TTipoParamSP.Input)
                 If Not Cmd.Execute Then
                     Throw New Exception(Cmd.MSG_Error)
                 End If
@@ -191,12 +191,12 @@ Namespace WELVAVEX.Seguridad
                 Dim Cmd As New TStoreProcedure(_Transaccion.Conexion)
                 Cmd.ResultData = False
                 Cmd.SpName = "P_Actualiza_Seg_Menu_Opciones_x_Usuario"
-                Cmd.Param(New TValue(Col.Usuario_Id), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(Col.Rol_Id), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue(0), TTipoParamSP.SP_In)
-                Cmd.Param(New TValue("BORRARXUSUARIO"), TTipoParamSP.SP_In)
+                Cmd.Param(New TValue(Col.Usuario_Id), TTipoParamSP.Input)
+                Cmd.Param(New TValue(Col.Rol_Id), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue(0), TTipoParamSP.Input)
+                Cmd.Param(New TValue("BORRARXUSUARIO"), TTipoParamSP.Input)
                 If Not Cmd.Execute Then
                     Throw New Exception(Cmd.MSG_Error)
                 End If

@@ -202,7 +202,7 @@ Partial Public Class TSegUsuario
             .From(New TFrom("Seg_Codigo_Doble_Factor", "A", True))
             .Where(New TField("DF_Id"), OperadoresFiltros.Igual, New TValue(pCodigo))
             .Where(New TField("DF_Usado"), OperadoresFiltros.Igual, New TValue(0))
-            .Where(New TField("DF_Fecha_Expira"), OperadoresFiltros.MayorIgual, New TValue(Now))
+            .Where(New TField("DF_Fecha_Expira"), OperadoresFiltros.MayorOIgual, New TValue(Now))
             If Not .Open() Then Throw New Exception(.MSG_Error)
         End With
         If Qry.Data.Rows.Count = 0 Then Return Nothing

@@ -16,7 +16,7 @@ Partial Public Class TSegUsuario
             ' This is a left join, so a user without a schedule is still returned. TIsNull then
             ' reports Horario_id as 0 for that user.
             Dim HorariosJoin As New TJoin(TTipoJoin.Left, "Seg_Horario_X_Usuario", "B", True)
-            HorariosJoin.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igualar, New TField("A", "Usuario_Id"))
+            HorariosJoin.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
             Dim Query As TExpresion
             Query = New TIsNull(New TField("B", "Horario_Id"), New TValue(0), "Horario_id")
@@ -51,7 +51,7 @@ Partial Public Class TSegUsuario
             ssql.Selected(Query)
             ssql.From(New TFrom("Seg_Usuario", "A", True))
             ssql.From(HorariosJoin)
-            ssql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igualar, New TValue(_Cols.Usuario_Id))
+            ssql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
             If ssql.Open Then
                 If ssql.RowCount > 0 Then
@@ -104,11 +104,11 @@ Partial Public Class TSegUsuario
             ssql.From(New TFrom("Seg_Usuario", "A", True))
             ' This role filter is always applied, even when Param.Rol is 0. With 0 it matches only
             ' users whose Rol_Id is 0, unlike the Lista_ methods, which skip the filter.
-            ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igualar, New TValue(Param.Rol))
+            ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(Param.Rol))
             If Param.TipoFiltro = TParam.Id Then
-                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
+                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
+                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If ssql.Open Then
@@ -143,12 +143,12 @@ Partial Public Class TSegUsuario
             ' A Rol of 0 means any role. A TipoFiltro other than Id or Nombre adds no id or name
             ' filter.
             If Param.Rol <> 0 Then
-                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igualar, New TValue(Param.Rol))
+                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(Param.Rol))
             End If
             If Param.TipoFiltro = TParam.Id Then
-                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
+                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
+                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If ssql.Open Then
@@ -175,7 +175,7 @@ Partial Public Class TSegUsuario
             Dim MenuxUsuarioJoin As TJoin
 
             MenuxUsuarioJoin = New TJoin(TTipoJoin.Inner, "Seg_Menu_x_Usuario", "MU", True)
-            MenuxUsuarioJoin.Where(New TField("MU", "Usuario_Id"), OperadoresFiltros.Igualar, New TField("A", "Usuario_Id"))
+            MenuxUsuarioJoin.Where(New TField("MU", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
             Dim ssql As New TQuery(_Transaccion.Conexion)
             Dim Lista As List(Of TRegSegUsuario) = New List(Of TRegSegUsuario)
@@ -189,18 +189,18 @@ Partial Public Class TSegUsuario
                 ' This is an inner join, so users with no menu row in the module are excluded. A
                 ' user with several menu rows there appears once per row unless Menu narrows it.
                 ssql.From(MenuxUsuarioJoin)
-                ssql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igualar, New TValue(Param.Modulo))
+                ssql.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Modulo))
                 If Param.Menu <> 0 Then
-                    ssql.Where(New TField("Menu_Id"), OperadoresFiltros.Igualar, New TValue(Param.Menu))
+                    ssql.Where(New TField("Menu_Id"), OperadoresFiltros.Igual, New TValue(Param.Menu))
                 End If
             End If
             If Param.Rol <> 0 Then
-                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igualar, New TValue(Param.Rol))
+                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(Param.Rol))
             End If
             If Param.TipoFiltro = TParam.Id Then
-                ssql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
+                ssql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
+                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If ssql.Open Then
@@ -229,12 +229,12 @@ Partial Public Class TSegUsuario
             ssql.From(New TFrom("Seg_Usuario", "A", True))
             ' A Rol of 0 means any role.
             If Param.Rol <> 0 Then
-                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igualar, New TValue(Param.Rol))
+                ssql.Where(New TField("Rol_Id"), OperadoresFiltros.Igual, New TValue(Param.Rol))
             End If
             If Param.TipoFiltro = TParam.Id Then
-                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igualar, New TValue(Param.Id))
+                ssql.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
+                ssql.Where(New TField("Usuario_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If ssql.Open Then
@@ -344,8 +344,8 @@ Partial Public Class TSegUsuario
                 .From(New TFrom("Seg_Usuario", "B", True))
                 ' The two FROM tables with this condition act as an inner join, so a token whose
                 ' user row is missing finds nothing.
-                .Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igualar, New TField("B", "Usuario_Id"))
-                .Where(New TField("A", "Token"), OperadoresFiltros.Igualar, New TValue(pLlave))
+                .Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
+                .Where(New TField("A", "Token"), OperadoresFiltros.Igual, New TValue(pLlave))
 
                 If ssql.Open Then
                     ' When no connection has this token, _Cols is reset and the method returns

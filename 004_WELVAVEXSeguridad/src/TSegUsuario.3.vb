@@ -226,7 +226,7 @@ Partial Public Class TSegUsuario
             If Param.TipoFiltro = TDato.Codigo Then
                 Query.Where(New TField("Usuario_Id"), TCompara.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TDato.Nombre Then
-                Query.Where(New TField("Usuario_Nombre"), TCompara.Empieza_con, New TConjunto(Param.Nombre))
+                Query.Where(New TField("Usuario_Nombre"), TCompara.Parecido, New TConjunto(Param.Nombre))
             End If
             If Query.Open Then
                 Usuarios = (From A In Query.Data.Rows Select New TRegSegUsuario With {.Usuario_Id = A("Usuario_Id"), .Nombre = A("Usuario_Nombre")}).ToList

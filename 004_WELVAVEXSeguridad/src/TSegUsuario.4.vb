@@ -30,9 +30,9 @@ Partial Public Class TSegUsuario
             _Select.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.Mayor, New TValue(pNivel_Padre))
             ' Sorting by parent, then role, then user keeps every role's users together under
             ' their parent.
-            _Select.OrdenBy("A", "Rol_Padre", TipoOrden.Asc)
-            _Select.OrdenBy("A", "Rol_Id", TipoOrden.Asc)
-            _Select.OrdenBy("B", "Usuario_Id", TipoOrden.Asc)
+            _Select.OrdenBy("A", "Rol_Padre", TipoOrden.Ascendente)
+            _Select.OrdenBy("A", "Rol_Id", TipoOrden.Ascendente)
+            _Select.OrdenBy("B", "Usuario_Id", TipoOrden.Ascendente)
 
 
             If _Select.Open() Then
@@ -76,7 +76,7 @@ Partial Public Class TSegUsuario
             _Select.Selected(New TField("A", "Usuario_Cuenta_Deshabilitada"))
             _Select.From(New TFrom("Seg_Usuario", "A", True))
             _Select.From(_join)
-            _Select.OrdenBy("A", "Usuario_Id", TipoOrden.Asc)
+            _Select.OrdenBy("A", "Usuario_Id", TipoOrden.Ascendente)
             ' Users marked with a non-zero Usuario_Eliminado are never returned.
             _Select.Where(New TField("A", "Usuario_Eliminado"), OperadoresFiltros.Igual, New TValue(0))
 

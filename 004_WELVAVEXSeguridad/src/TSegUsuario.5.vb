@@ -143,8 +143,8 @@ Partial Public Class TSegUsuario
                 .From(New TFrom("Seg_Conexiones", "A", True))
 
                 .Where(New TField("Token"), OperadoresFiltros.igual, New TValue(Datos(0).ToString))
-                .Where(New TField("Desde"), OperadoresFiltros.menor_igual, New TValue(Now))
-                .Where(New TField("Hasta"), OperadoresFiltros.mayor_igual, New TValue(Now))
+                .Where(New TField("Desde"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("Hasta"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
                 If Not .Open() Then
                     Throw New Exception(.MSG_Error)
@@ -185,8 +185,8 @@ Partial Public Class TSegUsuario
                 .Selected(New TField("A", "Token"))
                 .From(New TFrom("Seg_Conexiones", "A", True))
                 .Where(New TField("Token"), OperadoresFiltros.igual, New TValue(pLlave))
-                .Where(New TField("Desde"), OperadoresFiltros.menor_igual, New TValue(Now))
-                .Where(New TField("Hasta"), OperadoresFiltros.mayor_igual, New TValue(Now))
+                .Where(New TField("Desde"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("Hasta"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
                 If Not .Open() Then
                     Throw New Exception(.MSG_Error)

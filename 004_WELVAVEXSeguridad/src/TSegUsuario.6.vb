@@ -201,7 +201,7 @@ Partial Public Class TSegUsuario
                 End If
 
                 ' Single quotes are doubled so the list stays one SQL string literal.
-                Dim JA As New TJoin(TTipoJoin.Izquierda, "FN_Tabla_Sucursal('" & _Ciudades.Replace("'", "''") & "')", "B", False)
+                Dim JA As New TJoin(TTipoJoin.Left, "FN_Tabla_Sucursal('" & _Ciudades.Replace("'", "''") & "')", "B", False)
 
                 JA.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 JA.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -215,7 +215,7 @@ Partial Public Class TSegUsuario
                 TQL.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Vendedor_Id))
                 ' The left join plus the IS NULL test select this salesperson's links whose branch
                 ' is not in the new list.
-                TQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.IsNull, New TValue("NULL"))
+                TQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 ' Removed links are logged in Bit_Tabla_Borrar before the delete, while their
                 ' Consecutivo values can still be read.
@@ -245,7 +245,7 @@ Partial Public Class TSegUsuario
                 DQL.From(JA)
 
                 DQL.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Vendedor_Id))
-                DQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.IsNull, New TValue("NULL"))
+                DQL.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 If Not DQL.Execute Then
                     Throw New Exception(DQL.MSG_Error)

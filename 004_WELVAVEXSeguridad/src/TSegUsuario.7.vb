@@ -18,12 +18,12 @@ Partial Public Class TSegUsuario
             Borrar = New TDelete(_Transaccion.Conexion)
 
             Borrar.Table = "Seg_Cadena_x_Usuario"
-            Borrar.Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(pUsuario_Id))
+            Borrar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             If Not Borrar.Execute() Then Throw New Exception(Borrar.MSG_Error)
 
             Borrar.Clear()
             Borrar.Table = "Seg_Empresa_x_Usuario"
-            Borrar.Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(pUsuario_Id))
+            Borrar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             If Not Borrar.Execute() Then Throw New Exception(Borrar.MSG_Error)
 
             If Not IsNothing(pDatos) Then
@@ -74,7 +74,7 @@ Partial Public Class TSegUsuario
         Update.Table = "Seg_Usuario"
         Update.SetValue("Usuario_Intento", New TValue(pIntento))
 
-        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(_Cols.Usuario_Id))
+        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
         If Update.Execute Then
             Return True
         Else
@@ -92,7 +92,7 @@ Partial Public Class TSegUsuario
         Update.SetValue("Usuario_Intento", New TValue(0))
         Update.SetValue("Usuario_Cuenta_Bloqueada_Hasta", New TValue(Fecha))
 
-        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(_Cols.Usuario_Id))
+        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
         If Update.Execute Then
             Return True
         Else
@@ -108,7 +108,7 @@ Partial Public Class TSegUsuario
         Update.SetValue("Usuario_Cuenta_Bloqueada", New TValue(0))
         Update.SetValue("Usuario_Cuenta_Bloqueada_Hasta", New TValue(CDate("1900-01-01")))
 
-        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(_Cols.Usuario_Id))
+        Update.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
         If Update.Execute Then
             Return True
         Else
@@ -128,8 +128,8 @@ Partial Public Class TSegUsuario
             .Selected(New TField("A", "Usuario_Cuenta_Bloqueada"))
             .Selected(New TField("A", "Usuario_Intento"))
             .From(New TFrom("Seg_Usuario", "A", True))
-            .Where(New TField("Usuario_Login"), OperadoresFiltros.opEqual, New TValue(pLogin))
-            .Where(New TField("Usuario_Password"), OperadoresFiltros.opEqual, New TValue(EncriptarAES(pPassword)))
+            .Where(New TField("Usuario_Login"), OperadoresFiltros.Igual, New TValue(pLogin))
+            .Where(New TField("Usuario_Password"), OperadoresFiltros.Igual, New TValue(EncriptarAES(pPassword)))
         End With
 
         If Q1.Open Then
@@ -161,8 +161,8 @@ Partial Public Class TSegUsuario
                 .Selected(New TField("U", "Usuario_Nombre", "Nombre"))
                 .From(New TFrom("Seg_Usuario", "U", True))
                 .From(New TFrom("Seg_Menu_x_Usuario", "M", True))
-                .Where(New TField("M", "Modulo_Id"), OperadoresFiltros.opEqual, New TValue(4))
-                .Where(New TField("M", "Usuario_Id"), OperadoresFiltros.opEqual, New TField("U", "Usuario_Id"))
+                .Where(New TField("M", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(4))
+                .Where(New TField("M", "Usuario_Id"), OperadoresFiltros.Igual, New TField("U", "Usuario_Id"))
             End With
 
             With Q2
@@ -171,10 +171,10 @@ Partial Public Class TSegUsuario
                 .From(New TFrom("Seg_Usuario", "U", True))
                 .From(New TFrom("Seg_Usuario_x_Rol", "R", True))
                 .From(New TFrom("Seg_Menu_x_Rol", "M", True))
-                .Where(New TField("M", "Modulo_Id"), OperadoresFiltros.opEqual, New TValue(2))
-                .Where(New TField("M", "Menu_Id"), OperadoresFiltros.opEqual, New TValue(4))
-                .Where(New TField("M", "Rol_Id"), OperadoresFiltros.opEqual, New TField("R", "Rol_Id"))
-                .Where(New TField("R", "Usuario_Id"), OperadoresFiltros.opEqual, New TField("U", "Usuario_Id"))
+                .Where(New TField("M", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(2))
+                .Where(New TField("M", "Menu_Id"), OperadoresFiltros.Igual, New TValue(4))
+                .Where(New TField("M", "Rol_Id"), OperadoresFiltros.Igual, New TField("R", "Rol_Id"))
+                .Where(New TField("R", "Usuario_Id"), OperadoresFiltros.Igual, New TField("U", "Usuario_Id"))
                 .OrdenBy(New TField("U", "Usuario_Nombre"))
             End With
 
@@ -245,7 +245,7 @@ Partial Public Class TSegUsuario
                     .SetValue("Usuario_Huella1", New TValue(pHuella1))
                     .SetValue("Usuario_Huella2", New TValue(pHuella2))
                     .SetValue("Usuario_Fec_Actualizacion", New TValue(Now))
-                    .Where(New TField("Usuario_Id"), OperadoresFiltros.opEqual, New TValue(pUsuario_id))
+                    .Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_id))
                 End With
 
                 If Q1.Execute Then
@@ -286,7 +286,7 @@ Partial Public Class TSegUsuario
                 .Selected(New TValue(1, "Horario_Id"))
                 .Selected(New TField("", "case Usuario_Password_AES when 1 then case when '" & Replace(EncriptarAES(_Cols.Password), "'", "''") & "' = SU.Usuario_Password then 1 else 0 end else case when '" & Replace(Encriptar(_Cols.Password), "'", "''") & "' = SU.Usuario_Password then 1 else 0 end end", "ValidacionPassword"))
                 .From(New TFrom("Seg_Usuario", "SU", True))
-                .Where(New TField("SU", "Usuario_Login"), OperadoresFiltros.opEqual, New TValue(_Cols.Login))
+                .Where(New TField("SU", "Usuario_Login"), OperadoresFiltros.Igual, New TValue(_Cols.Login))
             End With
 
             If Q1.Open() Then
@@ -323,12 +323,12 @@ Partial Public Class TSegUsuario
             .Selected(New TField("A", "Usuario_Intento"))
             .Selected(New TField("A", "Usuario_Nombre"))
             .From(New TFrom("Seg_Usuario", "A", True))
-            .Where(New TField("Usuario_Login"), OperadoresFiltros.opEqual, New TValue(pLogin))
+            .Where(New TField("Usuario_Login"), OperadoresFiltros.Igual, New TValue(pLogin))
 
             If Col.Password_AES Then
-                .Where(New TField("Usuario_Password"), OperadoresFiltros.opEqual, New TValue(EncriptarAES(pPassword)))
+                .Where(New TField("Usuario_Password"), OperadoresFiltros.Igual, New TValue(EncriptarAES(pPassword)))
             Else
-                .Where(New TField("Usuario_Password"), OperadoresFiltros.opEqual, New TValue(Encriptar(pPassword)))
+                .Where(New TField("Usuario_Password"), OperadoresFiltros.Igual, New TValue(Encriptar(pPassword)))
             End If
         End With
 

@@ -31,14 +31,14 @@ Partial Public Class TSegUsuario
             Qs.From(New TFrom("Seg_Sucursal_x_Usuario", "S", True))
 
             'Where Conditions
-            Qs.Where(New TField("M", "Modulo_Id"), OperadoresFiltros.IN, New TConjunto("2,4"))
+            Qs.Where(New TField("M", "Modulo_Id"), OperadoresFiltros.En, New TConjunto("2,4"))
             ' The three tables are listed in FROM with no JOIN, so this condition and the one on
             ' S.Usuario_Id are the join. Dropping either one multiplies the rows.
             Qs.Where(New TField("M", "Usuario_Id"), OperadoresFiltros.Igual, New TField("U", "Usuario_Id"))
             Qs.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
-            Qs.Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(pParam.Sucursales))
+            Qs.Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(pParam.Sucursales))
             Qs.Where(New TField("S", "Usuario_Id"), OperadoresFiltros.Igual, New TField("U", "Usuario_Id"))
-            Qs.OrdenBy(New TField("U", "Usuario_Nombre"), TipoOrden.Asc)
+            Qs.OrdenBy(New TField("U", "Usuario_Nombre"), TipoOrden.Ascendente)
 
 
             If Qs.Open Then
@@ -133,12 +133,12 @@ Partial Public Class TSegUsuario
             _Query.From(New TFrom("Seg_Rol", "A", True))
             _Query.From(J1)
             _Query.From(J2)
-            _Query.Where(New TField("A", "Rol_Padre"), OperadoresFiltros.NoIgual, New TValue(pRolPadre))
-            _Query.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.MayorIgual, New TValue(pNivel_Padre))
+            _Query.Where(New TField("A", "Rol_Padre"), OperadoresFiltros.Diferente, New TValue(pRolPadre))
+            _Query.Where(New TField("A", "Rol_Nivel"), OperadoresFiltros.MayorOIgual, New TValue(pNivel_Padre))
 
-            _Query.OrdenBy("A", "Rol_Padre", TipoOrden.Asc)
-            _Query.OrdenBy("A", "Rol_Id", TipoOrden.Asc)
-            _Query.OrdenBy("B", "Usuario_Id", TipoOrden.Asc)
+            _Query.OrdenBy("A", "Rol_Padre", TipoOrden.Ascendente)
+            _Query.OrdenBy("A", "Rol_Id", TipoOrden.Ascendente)
+            _Query.OrdenBy("B", "Usuario_Id", TipoOrden.Ascendente)
             If _Query.Open Then
                 For Each Row As DataRow In _Query.Data.Rows
                     Dim Rc_Client As New TRegSegUsuario()
@@ -202,8 +202,8 @@ Partial Public Class TSegUsuario
 
             _Query.From(New TFrom("Seg_Usuario", "B", True))
             ' Restricts usuario_id to the set "1,3" as well as the name match.
-            _Query.Where(New TField("B", "usuario_id"), OperadoresFiltros.Igual_en, New TConjunto("1,3"))
-            _Query.Where(New TField("B", "usuario_nombre"), OperadoresFiltros.Como, New TConjunto(pNombre))
+            _Query.Where(New TField("B", "usuario_id"), OperadoresFiltros.En, New TConjunto("1,3"))
+            _Query.Where(New TField("B", "usuario_nombre"), OperadoresFiltros.Parecido, New TConjunto(pNombre))
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then
@@ -246,8 +246,8 @@ Partial Public Class TSegUsuario
             SP.ResultData = True
             ' Role parent goes first and level second, the reverse of this method's parameter
             ' order.
-            SP.Param(New TValue(pRolPadre), TTipoParamSP.Entrada)
-            SP.Param(New TValue(pNivel_Padre), TTipoParamSP.Entrada)
+            SP.Param(New TValue(pRolPadre), TTipoParamSP.Input)
+            SP.Param(New TValue(pNivel_Padre), TTipoParamSP.Input)
             SP.SpName = "Lista_Usuario_x_Rol_Multiple"
             If SP.Execute = False Then Throw New Exception(SP.MSG_Error)
             ' DataSet table names must be unique. If _Data already holds a table named "Lista",

@@ -225,7 +225,7 @@ Namespace WELVAVEX.Seguridad
                     .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
                     ' NoEsta means the branches named in pParam.Sucursales are left out. Every
                     ' other branch of the company is the one marked offline.
-                    .Where(New TField("Suc_Id"), OperadoresFiltros.NoEsta, New TConjunto(pParam.Sucursales))
+                    .Where(New TField("Suc_Id"), OperadoresFiltros.No_En, New TConjunto(pParam.Sucursales))
                 End With
 
                 With Sql
@@ -268,7 +268,7 @@ Namespace WELVAVEX.Seguridad
                 ' This uses the same NoEsta rule as Sucursales_Offline_Insertar. The rows deleted
                 ' are for the company branches that are not in pParam.Sucursales, so the list
                 ' passed in names the branches to keep.
-                Sql.Where(New TField("Suc_id"), OperadoresFiltros.NoEsta, New TConjunto(pParam.Sucursales))
+                Sql.Where(New TField("Suc_id"), OperadoresFiltros.No_En, New TConjunto(pParam.Sucursales))
 
                 If Sql.Execute Then
                     ' The log is written only after a successful delete. A False from the log does
@@ -587,7 +587,7 @@ Namespace WELVAVEX.Seguridad
                     End If
 
                     ' Filtro Sucursales en Cache
-                    .Where(New TField("E", "Suc_Id"), OperadoresFiltros.NoEsta, New TField("select Suc_id from Sucursal_Offline where Emp_Id = " & Param.Empresa))
+                    .Where(New TField("E", "Suc_Id"), OperadoresFiltros.No_En, New TField("select Suc_id from Sucursal_Offline where Emp_Id = " & Param.Empresa))
 
                     ' Ordenamiento
                     .OrdenBy(New TField("A", "Emp_Nombre"))

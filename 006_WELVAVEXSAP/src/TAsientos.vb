@@ -151,7 +151,7 @@ Public Class TAsientos
             ' This list must stay in step with the AddWhen codes of lcTipoAsientoDef. A type
             ' missing here is never sent, and a type added here without an AddWhen is labelled
             ' Indefinido.
-            Sql.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.[In], New TConjunto("'FACT_CON', 'INV_SUC', 'APART','PAGO_CRE','FACT_CRE','LINEA','GASTO_INT','INCOBRABLE','SEI','INGSAL_CAJA','SERV_EXT','RET_DIV'"))
+            Sql.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.En, New TConjunto("'FACT_CON', 'INV_SUC', 'APART','PAGO_CRE','FACT_CRE','LINEA','GASTO_INT','INCOBRABLE','SEI','INGSAL_CAJA','SERV_EXT','RET_DIV'"))
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
             ' Joining the company's local-currency row supplies Moneda_id. A company with no such
             ' row yields no entries, and more than one such row would repeat each entry.

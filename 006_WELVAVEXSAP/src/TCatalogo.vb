@@ -153,8 +153,8 @@ Public Class TCatalogo
 		' rule holds for every pActivo and pActiva in this class.
 		lUpd.SetValue("Banco_Activo", New TValue(pActivo > 0))
 		lUpd.SetValue("Moneda_id", New TValue(pMonedaBase))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		' This is an upsert keyed by company and interface code. A run that matches no row leads
 		' to an insert, and a failed update returns False without trying the insert.
@@ -214,9 +214,9 @@ Public Class TCatalogo
 		lUpd.SetValue("CuentaContable", New TValue(pCuentaContable))
 		lUpd.SetValue("Moneda_Id", New TValue(pMoneda_id))
 		lUpd.SetValue("CuentaBancaria_Activa", New TValue(pActivo > 0))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
-		lUpd.Where(New TField("CuentaBancaria_id"), OperadoresFiltros._Igual, New TValue(pCuentaBancaria_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("CuentaBancaria_id"), OperadoresFiltros.Igual, New TValue(pCuentaBancaria_Id))
 
 		' The key is company, chain and the CuentaBancaria_id from the caller; no id is generated
 		' here.
@@ -272,9 +272,9 @@ Public Class TCatalogo
 
 		lQry.Selected(New TField("A", "Cliente_id"))
 		lQry.From(New TFrom("Cliente", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lQry.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
-		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lQry.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
+		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		If lQry.Open Then
 			If lQry.RowCount > 0 Then
@@ -303,9 +303,9 @@ Public Class TCatalogo
 				lUpd.SetValue("Cliente_Solo_Efectivo", New TValue(0))
 				lUpd.SetValue("Cliente_Fec_Actualizacion", New TValue(Now))
 				lUpd.SetValue("Cliente_Activo", New TValue(pActivo > 0))
-				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-				lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
-				lUpd.Where(New TField("Cliente_id"), OperadoresFiltros._Igual, New TValue(_ColCliente.Cliente_Id))
+				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+				lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
+				lUpd.Where(New TField("Cliente_id"), OperadoresFiltros.Igual, New TValue(_ColCliente.Cliente_Id))
 
 				If lUpd.Execute Then
 					If lUpd.RowAfected = 0 Then
@@ -388,10 +388,10 @@ Public Class TCatalogo
 
 			lQry.Selected(New TField("A", "Codigo_Socio"))
 			lQry.From(New TFrom("SAP_ClaseContable", "A", True))
-			lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-			lQry.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
-			lQry.Where(New TField("Tipo_SocioNegocio"), OperadoresFiltros._Igual, New TValue(pTipo))
-			lQry.Where(New TField("Codigo_Socio"), OperadoresFiltros._Igual, New TValue(pCodigo_id))
+			lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+			lQry.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
+			lQry.Where(New TField("Tipo_SocioNegocio"), OperadoresFiltros.Igual, New TValue(pTipo))
+			lQry.Where(New TField("Codigo_Socio"), OperadoresFiltros.Igual, New TValue(pCodigo_id))
 
 			If lQry.Open Then
 				' Existence is checked by query first, so the update below always has a row to
@@ -401,10 +401,10 @@ Public Class TCatalogo
 
 					lUpd.Table = "SAP_ClaseContable"
 					lUpd.SetValue("ClaseContable", New TValue(pClaseContable))
-					lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-					lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
-					lUpd.Where(New TField("Tipo_SocioNegocio"), OperadoresFiltros._Igual, New TValue(pTipo))
-					lUpd.Where(New TField("Codigo_Socio"), OperadoresFiltros._Igual, New TValue(pCodigo_id))
+					lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+					lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
+					lUpd.Where(New TField("Tipo_SocioNegocio"), OperadoresFiltros.Igual, New TValue(pTipo))
+					lUpd.Where(New TField("Codigo_Socio"), OperadoresFiltros.Igual, New TValue(pCodigo_id))
 
 					If lUpd.Execute Then
 						If lUpd.RowAfected = 0 Then
@@ -463,9 +463,9 @@ Public Class TCatalogo
 		lUpd.SetValue("Estado", New TValue(pActivo > 0))
 		lUpd.SetValue("Fecha_Actualizacion", New TValue(Now))
 
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
-		lUpd.Where(New TField("ID"), OperadoresFiltros._Igual, New TValue(pID))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(pID))
 
 		If lUpd.Execute Then
 			If lUpd.RowAfected = 0 Then
@@ -516,7 +516,7 @@ Public Class TCatalogo
 		lUpd.Table = "Banco"
 		lUpd.SetValue("Banco_Activo", New TValue(False))
 		lUpd.SetValue("Banco_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
 
 		If lUpd.Execute Then
@@ -536,8 +536,8 @@ Public Class TCatalogo
 
 		lUpd.Table = "SAP_Cuenta_Bancaria"
 		lUpd.SetValue("CuentaBancaria_Activa", New TValue(False))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_id))
 
 		If lUpd.Execute Then
 			Return True
@@ -557,9 +557,9 @@ Public Class TCatalogo
 		lUpd.Table = "Cliente"
 		lUpd.SetValue("Cliente_Activo", New TValue(0))
 		lUpd.SetValue("Cliente_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_id))
-		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Distinto, New TValue(""))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_id))
+		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Diferente, New TValue(""))
 
 		If lUpd.Execute Then
 			Return True
@@ -580,8 +580,8 @@ Public Class TCatalogo
 			lUpd.Table = "SAP_Catalogo"
 			lUpd.SetValue("Estado", New TValue(False))
 			lUpd.SetValue("Fecha_Actualizacion", New TValue(Now))
-			lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-			lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+			lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+			lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 			If lUpd.Execute Then
 				Return True
@@ -613,22 +613,22 @@ Public Class TCatalogo
 			lUpd.From(New TFrom("CON_Asiento_Definicion", "A", True))
 			lUpd.From(New TFrom("SAP_Catalogo", "B", True))
 			lUpd.From(New TFrom("Sucursal", "C", True))
-			lUpd.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-			lUpd.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+			lUpd.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+			lUpd.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 			' A definition belongs to a branch, so the branch row supplies the chain that is
 			' compared with the catalogue's chain.
-			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-			lUpd.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TField("C", "Suc_id"))
+			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+			lUpd.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
 
-			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-			lUpd.Where(New TField("C", "Cadena_Id"), OperadoresFiltros._Igual, New TField("B", "Cadena_Id"))
+			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+			lUpd.Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
-			lUpd.Where(New TField("A", "Asiento_Cuenta_Conta"), OperadoresFiltros._Igual, New TField("B", "Cuenta"))
-			lUpd.Where(New TField("B", "Estado"), OperadoresFiltros._Igual, New TValue(0))
+			lUpd.Where(New TField("A", "Asiento_Cuenta_Conta"), OperadoresFiltros.Igual, New TField("B", "Cuenta"))
+			lUpd.Where(New TField("B", "Estado"), OperadoresFiltros.Igual, New TValue(0))
 
 			' Excludes cost-centre definitions, whose Asiento_Cuenta_Conta holds a cost centre
 			' rather than an account.
-			lUpd.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros._Distinto, New TValue("CC"))
+			lUpd.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Diferente, New TValue("CC"))
 			
 			If lUpd.Execute Then
 				Return True
@@ -654,7 +654,7 @@ Public Class TCatalogo
 		lUpd.Table = "Tarjeta"
 		lUpd.SetValue("Tarjeta_Activa", New TValue(False))
 		lUpd.SetValue("Tarjeta_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -674,7 +674,7 @@ Public Class TCatalogo
 		lUpd.Table = "Moneda"
 		lUpd.SetValue("Moneda_Activa", New TValue(False))
 		lUpd.SetValue("Moneda_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -694,8 +694,8 @@ Public Class TCatalogo
 		lUpd.Table = "SAP_TipoAsiento"
 		lUpd.SetValue("Estado", New TValue(False))
 		lUpd.SetValue("Fecha_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -715,8 +715,8 @@ Public Class TCatalogo
 		lUpd.Table = "Proveedor"
 		lUpd.SetValue("Proveedor_Activo", New TValue(False))
 		lUpd.SetValue("Prov_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -736,8 +736,8 @@ Public Class TCatalogo
 		lUpd.Table = "SAP_Catalogo_Centro_Costo"
 		lUpd.SetValue("Estado", New TValue(0))
 		lUpd.SetValue("Fecha_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -763,18 +763,18 @@ Public Class TCatalogo
 			lUpd.From(New TFrom("CON_Asiento_Definicion", "A", True))
 			lUpd.From(New TFrom("SAP_Catalogo_Centro_Costo", "B", True))
 			lUpd.From(New TFrom("Sucursal", "C", True))
-			lUpd.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-			lUpd.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
-			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-			lUpd.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TField("C", "Suc_id"))
+			lUpd.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+			lUpd.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
+			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+			lUpd.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
 
-			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-			lUpd.Where(New TField("C", "Cadena_Id"), OperadoresFiltros._Igual, New TField("B", "Cadena_Id"))
+			lUpd.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+			lUpd.Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
-			lUpd.Where(New TField("A", "Asiento_Cuenta_Conta"), OperadoresFiltros._Igual, New TField("B", "Centro_Costo"))
-			lUpd.Where(New TField("B", "Estado"), OperadoresFiltros._Igual, New TValue(0))
+			lUpd.Where(New TField("A", "Asiento_Cuenta_Conta"), OperadoresFiltros.Igual, New TField("B", "Centro_Costo"))
+			lUpd.Where(New TField("B", "Estado"), OperadoresFiltros.Igual, New TValue(0))
 
-			lUpd.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros._Igual, New TValue("CC"))
+			lUpd.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue("CC"))
 
 			If lUpd.Execute Then
 				Return True
@@ -798,8 +798,8 @@ Public Class TCatalogo
 
 		lUpd.Table = "Cadena"
 		lUpd.SetValue("Cadena_UtilizaCentroCosto", New TValue(pUtiliza_CC))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -818,8 +818,8 @@ Public Class TCatalogo
 		lUpd.Table = "Vendedor"
 		lUpd.SetValue("Vendedor_Activo", New TValue(0))
 		lUpd.SetValue("Vendedor_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
 		If lUpd.Execute Then
 			Return True
@@ -838,8 +838,8 @@ Public Class TCatalogo
 
 		lQry.Selected(New TField("A", "Tarjeta_Id"))
 		lQry.From(New TFrom("Tarjeta", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		If lQry.Open Then
 			' The update below is keyed by interface code, not by the Tarjeta_Id read here. That
@@ -854,8 +854,8 @@ Public Class TCatalogo
 				lUpd.SetValue("Tarjeta_Fec_Actualizacion", New TValue(Now))
 				' Every card sent is marked active again, which undoes Tarjeta_Inactiva for it.
 				lUpd.SetValue("Tarjeta_Activa", New TValue(True))
-				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 				If lUpd.Execute Then
 					If lUpd.RowAfected = 0 Then
@@ -917,8 +917,8 @@ Public Class TCatalogo
 		lUpd.SetValue("Moneda_Local", New TValue(pMoneda_local))
 		lUpd.SetValue("Moneda_Activa", New TValue(pActiva > 0))
 		lUpd.SetValue("Moneda_Fec_Actualizacion", New TValue(Now))
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		If lUpd.Execute Then
 			If lUpd.RowAfected = 0 Then
@@ -964,8 +964,8 @@ Public Class TCatalogo
 				' If there is no "Moneda_Local" parameter row, nothing is updated and the method
 				' still returns True; no row is inserted.
 				lUpd.SetValue("Parametro_Valor", New TValue(_ColMoneda.Moneda_Id))
-				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-				lUpd.Where(New TField("Parametro_Nombre"), OperadoresFiltros._Igual, New TValue("Moneda_Local"))
+				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+				lUpd.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Moneda_Local"))
 
 				If Not lUpd.Execute Then
 					Save_Msg(Me, lUpd.MSG_Error, "Moneda_Actualiza")
@@ -1000,9 +1000,9 @@ Public Class TCatalogo
 		lUpd.SetValue("Estado", New TValue(True))
 		lUpd.SetValue("Fecha_Actualizacion", New TValue(Now))
 
-		lUpd.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
-		lUpd.Where(New TField("ID"), OperadoresFiltros._Igual, New TValue(pID))
+		lUpd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(pID))
 
 
 		If lUpd.Execute Then
@@ -1065,9 +1065,9 @@ Public Class TCatalogo
 
 		lQry.Selected(New TField("A", "Prov_id"))
 		lQry.From(New TFrom("Proveedor", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lQry.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
-		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lQry.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
+		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		If lQry.Open Then
 			If lQry.RowCount > 0 Then
@@ -1086,10 +1086,10 @@ Public Class TCatalogo
 
 				lUpd.SetValue("Prov_Fec_Actualizacion", New TValue(Now))
 				lUpd.SetValue("Proveedor_Activo", New TValue(pActivo > 0))
-				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-				lUpd.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena))
+				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+				lUpd.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena))
 				' The update is keyed by interface code. Prov_Id is only copied to ColProveedor.
-				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 				If lUpd.Execute Then
 					If lUpd.RowAfected = 0 Then
@@ -1192,9 +1192,9 @@ Public Class TCatalogo
 
 		lQry.Selected(New TField("A", "Vendedor_Id"))
 		lQry.From(New TFrom("Vendedor", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lQry.Where(New TField("Cadena_id"), OperadoresFiltros._Igual, New TValue(pCadena_id))
-		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lQry.Where(New TField("Cadena_id"), OperadoresFiltros.Igual, New TValue(pCadena_id))
+		lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 		If lQry.Open Then
 			If lQry.RowCount > 0 Then
@@ -1211,9 +1211,9 @@ Public Class TCatalogo
 				lUpd.SetValue("Vendedor_Nombre_Completo", New TValue(pVendedorNombre & " " & pVendedorApellido1 & " " & pVendedorApellido2))
 				lUpd.SetValue("Vendedor_Fec_Actualizacion", New TValue(Now))
 				lUpd.SetValue("Vendedor_Activo", New TValue(pActivo > 0))
-				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-				lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_id))
-				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCodigo_Interfaz))
+				lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+				lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_id))
+				lUpd.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCodigo_Interfaz))
 
 				If lUpd.Execute Then
 					If lUpd.RowAfected = 0 Then
@@ -1290,9 +1290,9 @@ Public Class TCatalogo
 		lUpd.SetValue("Dimension_ID", New TValue(pDimension_ID))
 		lUpd.SetValue("Dimension_Nombre", New TValue(pDimension_Nombre))
 
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
-		lUpd.Where(New TField("ID"), OperadoresFiltros._Igual, New TValue(pID))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(pID))
 
 		If lUpd.Execute Then
 			' No matching ID means the cost centre is new and is inserted with the same values.
@@ -1346,12 +1346,12 @@ Public Class TCatalogo
 		lUpd.SetValue("Cambio_Monto", New TValue(pMonto))
 		lUpd.SetValue("Cambio_Fec_Actualizacion", New TValue(Now))
 
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Moneda_Id"), OperadoresFiltros._Igual, New TValue(lMoneda))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Moneda_Id"), OperadoresFiltros.Igual, New TValue(lMoneda))
 		' The key is the day as an eight-character yyyyMMdd text, with the time of pFecha dropped.
 		' That keeps one rate per currency per day, and a second call on the same day overwrites
 		' Cambio_Monto.
-		lUpd.Where(New TField("Fecha_Id"), OperadoresFiltros._Igual, New TValue(Format(pFecha, "yyyyMMdd")))
+		lUpd.Where(New TField("Fecha_Id"), OperadoresFiltros.Igual, New TValue(Format(pFecha, "yyyyMMdd")))
 
 		If lUpd.Execute Then
 			If lUpd.RowAfected = 0 Then
@@ -1394,10 +1394,10 @@ Public Class TCatalogo
 		Dim lUpd As New TDelete(_Transaccion.Conexion)
 
 		lUpd.Table = "SAP_Documento_x_Cliente"
-		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena_Id))
+		lUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+		lUpd.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
-		lUpd.Where(New TField("Cliente_id"), OperadoresFiltros._Igual, New TValue(pCliente_id))
+		lUpd.Where(New TField("Cliente_id"), OperadoresFiltros.Igual, New TValue(pCliente_id))
 
 		If Not lUpd.Execute Then
 			Save_Msg(Me, lUpd.MSG_Error, "Documento_x_Cliente_Elimina")
@@ -1509,7 +1509,7 @@ Public Class TCatalogo
 			lQry.Selected(New TField("A", "Categoria_Id"))
 			lQry.Selected(New TField("A", "SubCategoria_Id"))
 			lQry.From(New TFrom("SubCategoria_Proveedor ", "A", True))
-			lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+			lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 			If lQry.Open Then
 				If lQry.RowCount > 0 Then
@@ -1532,8 +1532,8 @@ Public Class TCatalogo
 
 			lQry.Selected(New TField("A", "Moneda_Id"))
 			lQry.From(New TFrom("Moneda", "A", True))
-			lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
-			lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(pCod_Interface))
+			lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+			lQry.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(pCod_Interface))
 
 			If lQry.Open Then
 				If lQry.RowCount > 0 Then
@@ -1561,7 +1561,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Banco_Id"), "Maximo"))
 		lQry.From(New TFrom("Banco", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1585,7 +1585,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Cliente_Id"), "Maximo"))
 		lQry.From(New TFrom("Cliente", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1609,7 +1609,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Tarjeta_Id"), "Maximo"))
 		lQry.From(New TFrom("Tarjeta", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1633,7 +1633,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Moneda_Id"), "Maximo"))
 		lQry.From(New TFrom("Moneda", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1653,7 +1653,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Impuesto_Id"), "Maximo"))
 		lQry.From(New TFrom("Impuesto", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1677,7 +1677,7 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Categoria_Id"), "Maximo"))
 		lQry.From(New TFrom("Categoria_Proveedor", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1701,8 +1701,8 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Prov_Id"), "Maximo"))
 		lQry.From(New TFrom("Proveedor", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
-		lQry.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then
@@ -1726,8 +1726,8 @@ Public Class TCatalogo
 
 		lQry.Selected(New TMax(New TField("A", "Vendedor_Id"), "Maximo"))
 		lQry.From(New TFrom("Vendedor", "A", True))
-		lQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmpresa))
-		lQry.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(pCadena))
+		lQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+		lQry.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena))
 
 		If lQry.Open Then
 			If IsDBNull(lQry.Data.Rows(0).Item("Maximo")) Then

@@ -404,7 +404,7 @@ Public Class TDeposito
                 ' Detail rows with Tarjeta_id 0 are not card payments and are excluded.
                 Cmd.Where(New TField("A", "Tarjeta_id"), OperadoresFiltros.Diferente, New TValue(0))
 
-                Cmd.OrdenBy(New TField("C", "Tarjeta_Id"), TipoOrden.Asc)
+                Cmd.OrdenBy(New TField("C", "Tarjeta_Id"), TipoOrden.Ascendente)
 
                 If Cmd.Open() Then
                     _Eof = (Cmd.RowCount <= 0)

@@ -45,7 +45,7 @@ Public Class TFacturas
         Try
             ' The ledger class is looked up for the customer as business partner type "C". It is a
             ' left join, so a customer without a class is still listed.
-            Dim WJoin As New TJoin(TTipoJoin.LeftJoin, "SAP_ClaseContable", "CC", True)
+            Dim WJoin As New TJoin(TTipoJoin.Left, "SAP_ClaseContable", "CC", True)
             WJoin.Where(New TField("CC", "Emp_id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_id"))
             WJoin.Where(New TField("CC", "Cadena_id"), OperadoresFiltros.IGUAL, New TField("B", "Cadena_id"))
             WJoin.Where(New TField("CC", "Tipo_SocioNegocio"), OperadoresFiltros.IGUAL, New TValue("C"))
@@ -167,7 +167,7 @@ Public Class TFacturas
 
             ' The tax-exemption parameter is looked up per chain. Because it is a left join, lines
             ' still come back when the parameter is absent.
-            Dim WJoin4 As New TJoin(TTipoJoin.LeftJoin, "Parametro_Cadena", "B", True)
+            Dim WJoin4 As New TJoin(TTipoJoin.Left, "Parametro_Cadena", "B", True)
             WJoin4.Where(New TField("B", "Emp_id"), OperadoresFiltros.IGUAL, New TField("A", "Emp_id"))
             WJoin4.Where(New TField("B", "Cadena_id"), OperadoresFiltros.IGUAL, New TValue(pEncabezado.Cadena_id))
             WJoin4.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.IGUAL, New TValue("SAPImpuestoExento"))
@@ -191,7 +191,7 @@ Public Class TFacturas
             WSelect.Where(New TField("A", "Caja_id"), OperadoresFiltros.IGUAL, New TField("B", "FactCaja_id"))
             WSelect.Where(New TField("A", "Factura_id"), OperadoresFiltros.IGUAL, New TField("B", "FactFactura_id"))
 
-            Dim WJoin As New TJoin(TTipoJoin.LeftJoin, WSelect, "C")
+            Dim WJoin As New TJoin(TTipoJoin.Left, WSelect, "C")
             WJoin.Where(New TField("C", "Orden"), OperadoresFiltros.IGUAL, New TField("A", "Orden"))
 
             Dim Query As New TQuery(_Transaccion.Conexion)

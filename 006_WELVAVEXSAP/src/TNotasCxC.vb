@@ -236,7 +236,7 @@ Public Class TNotasCxC
             Query.Where(New TField("A", "Documento"), OperadoresFiltros.igual, New TValue(pEncabezado.Documento))
             ' Lines are sorted by the note's stored Orden, even when the value sent out is the
             ' invoice position.
-            Query.OrdenBy(New TField("A", "Orden"), TipoOrden.ASC)
+            Query.OrdenBy(New TField("A", "Orden"), TipoOrden.Ascendente)
             If Query.Open Then
                 _Eof = (Query.RowCount() <= 0)
                 _MsgError = ""

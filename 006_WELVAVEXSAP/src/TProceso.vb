@@ -220,7 +220,7 @@ Public Class TProceso
             ' listed.
             Select Case Param.TipoFiltro
                 Case TParam.FullName
-                    Sql.Where(New TField("A", "Proceso_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    Sql.Where(New TField("A", "Proceso_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Case TParam.Id
                     ' The id is passed as text inside a TConjunto, the same form the name filter
                     ' uses.

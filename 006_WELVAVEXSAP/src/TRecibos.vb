@@ -153,15 +153,15 @@ Public Class TRecibos : Inherits TManagerTable
 
             ' Left joins keep cash lines, which have no bank or card. ISNULL turns missing names
             ' and codes into "", so the assignments below do not receive DBNull.
-            Dim cJoinBanco As New TJoin(TTipoJoin.LeftJoin, "Banco", "B", True)
+            Dim cJoinBanco As New TJoin(TTipoJoin.Left, "Banco", "B", True)
             cJoinBanco.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             cJoinBanco.Where(New TField("B", "Banco_Id"), OperadoresFiltros.Igual, New TField("A", "Banco_Id"))
 
-            Dim cJoinTarjeta As New TJoin(TTipoJoin.LeftJoin, "Tarjeta", "C", True)
+            Dim cJoinTarjeta As New TJoin(TTipoJoin.Left, "Tarjeta", "C", True)
             cJoinTarjeta.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             cJoinTarjeta.Where(New TField("C", "Tarjeta_id"), OperadoresFiltros.Igual, New TField("A", "Tarjeta_id"))
 
-            Dim ctjoin As New TJoin(TTipoJoin.LeftJoin, "Autorizador_X_Tarjeta", "D", True)
+            Dim ctjoin As New TJoin(TTipoJoin.Left, "Autorizador_X_Tarjeta", "D", True)
             ctjoin.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ctjoin.Where(New TField("D", "Tarjeta_id"), OperadoresFiltros.Igual, New TField("A", "Tarjeta_id"))
             ctjoin.Where(New TField("D", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("A", "Autorizador_Id"))
@@ -202,7 +202,7 @@ Public Class TRecibos : Inherits TManagerTable
             ' holds the payment form that is tested below.
             _Q1.Where(New TField("A", "Recibo_Tipo_Id"), OperadoresFiltros.Igual, New TValue(pEncabezado.Tipo_id))
             _Q1.Where(New TField("A", "Recibo_id"), OperadoresFiltros.Igual, New TValue(pEncabezado.Recibo_id))
-            _Q1.OrdenBy(New TField("A", "Pago_id"), TipoOrden.Asc)
+            _Q1.OrdenBy(New TField("A", "Pago_id"), TipoOrden.Ascendente)
 
             If _Q1.Open Then
                 _Eof = _Q1.RowCount <= 0

@@ -31,16 +31,16 @@ Partial Public Class TSugerido
             ' never reaches the ticket or distribution checks below. Reordering them changes the
             ' result.
             Dim estado As New TCase(Nothing, New TValue(TEstadoSugerido.NoExiste), "Estado")
-            estado.AddWhen(New TField("A", "Orden_Estado"), OperadoresFiltros.Equal, New TValue("RE"), estadoMonitor)
-            estado.AddWhen(New TField("D", "Boleta_estado"), OperadoresFiltros.Is, New TValue(""), New TValue(TEstadoSugerido.NoExisteEntrada))
-            estado.AddWhen(New TField("D", "Boleta_estado"), OperadoresFiltros.Different, New TValue("PD"), New TValue(TEstadoSugerido.EntradaNoAplicada))
-            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Is, New TValue(""), New TValue(TEstadoSugerido.NoExisteDistribucion))
-            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Equal, New TValue("DI"), New TValue(TEstadoSugerido.ExisteDistribucion))
-            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Equal, New TValue("RE"), New TValue(TEstadoSugerido.ExisteDistribucion))
+            estado.AddWhen(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("RE"), estadoMonitor)
+            estado.AddWhen(New TField("D", "Boleta_estado"), OperadoresFiltros.Es_Nulo, New TValue(""), New TValue(TEstadoSugerido.NoExisteEntrada))
+            estado.AddWhen(New TField("D", "Boleta_estado"), OperadoresFiltros.Diferente, New TValue("PD"), New TValue(TEstadoSugerido.EntradaNoAplicada))
+            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Es_Nulo, New TValue(""), New TValue(TEstadoSugerido.NoExisteDistribucion))
+            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Igual, New TValue("DI"), New TValue(TEstadoSugerido.ExisteDistribucion))
+            estado.AddWhen(New TMin(New TField("E", "Estado")), OperadoresFiltros.Igual, New TValue("RE"), New TValue(TEstadoSugerido.ExisteDistribucion))
 
             '#######################################################################################################
             Dim estadoDetallado As New TCase(Nothing, New TValue(TEstadoDetalle.Pendiente))
-            estadoDetallado.AddWhen(New TField("E", "Boleta_Id_Suc_Entrada"), OperadoresFiltros.Greater, New TValue(0), New TValue(TEstadoDetalle.PendienteApl))
+            estadoDetallado.AddWhen(New TField("E", "Boleta_Id_Suc_Entrada"), OperadoresFiltros.Mayor, New TValue(0), New TValue(TEstadoDetalle.PendienteApl))
 
             ' This gives a per-row code for each monitor row: RE and AP map to PendienteApl, MA
             ' depends on whether a branch entry ticket exists, and any other code gives 0. Its SUM
@@ -56,31 +56,31 @@ Partial Public Class TSugerido
 
             ' Inner join, so orders with no matching receipt header in Boleta_Local_Encabezado are
             ' left out of the list.
-            Dim joinCedi As New TJoin(TTipoJoin._Inner, "Boleta_Local_Encabezado", "D", True)
-            joinCedi.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            joinCedi.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Equal, New TField("A", "Suc_Id"))
-            joinCedi.Where(New TField("D", "Bodega_id"), OperadoresFiltros.Equal, New TField("A", "Bodega_id"))
+            Dim joinCedi As New TJoin(TTipoJoin.Inner, "Boleta_Local_Encabezado", "D", True)
+            joinCedi.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            joinCedi.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            joinCedi.Where(New TField("D", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
 
-            joinCedi.Where(New TField("D", "Orden_id"), OperadoresFiltros.Equal, New TField("A", "Orden_id"))
-            joinCedi.Where(New TField("D", "Prov_id"), OperadoresFiltros.Equal, New TField("A", "Prov_id"))
+            joinCedi.Where(New TField("D", "Orden_id"), OperadoresFiltros.Igual, New TField("A", "Orden_id"))
+            joinCedi.Where(New TField("D", "Prov_id"), OperadoresFiltros.Igual, New TField("A", "Prov_id"))
 
             ' Also inner, so only orders that already have monitor rows appear. The order's Suc_Id
             ' is matched as the CEDI of the distribution.
-            Dim joinMonitorDist As New TJoin(TTipoJoin._Inner, "Sugerido_Monitor_Distribucion", "E", True)
-            joinMonitorDist.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            joinMonitorDist.Where(New TField("E", "CEDI_Id"), OperadoresFiltros.Equal, New TField("A", "Suc_Id"))
-            joinMonitorDist.Where(New TField("E", "Orden_id"), OperadoresFiltros.Equal, New TField("A", "Orden_id"))
+            Dim joinMonitorDist As New TJoin(TTipoJoin.Inner, "Sugerido_Monitor_Distribucion", "E", True)
+            joinMonitorDist.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            joinMonitorDist.Where(New TField("E", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            joinMonitorDist.Where(New TField("E", "Orden_id"), OperadoresFiltros.Igual, New TField("A", "Orden_id"))
 
             ' Nothing from B is selected. Because its rows still take part in the grouping, they
             ' affect CantRE and CantTotal.
-            Dim joinPedidoIns As New TJoin(TTipoJoin._Left, "Sugerido_Pedido_Orden_Detalle", "B", True)
-            joinPedidoIns.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            joinPedidoIns.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Equal, New TField("A", "Suc_Id"))
-            joinPedidoIns.Where(New TField("B", "Documento_id"), OperadoresFiltros.Equal, New TField("A", "Orden_id"))
+            Dim joinPedidoIns As New TJoin(TTipoJoin.Left, "Sugerido_Pedido_Orden_Detalle", "B", True)
+            joinPedidoIns.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            joinPedidoIns.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            joinPedidoIns.Where(New TField("B", "Documento_id"), OperadoresFiltros.Igual, New TField("A", "Orden_id"))
 
-            Dim joinProveedor As New TJoin(TTipoJoin._Left, "Proveedor", "C", True)
-            joinProveedor.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            joinProveedor.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Equal, New TField("A", "Prov_Id"))
+            Dim joinProveedor As New TJoin(TTipoJoin.Left, "Proveedor", "C", True)
+            joinProveedor.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            joinProveedor.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
             Dim oSelect As New TQuery(_Transaccion.Conexion)
             oSelect.Selected(New TField("C", "Prov_Nombre", "Prov_Nombre"))
@@ -105,19 +105,19 @@ Partial Public Class TSugerido
             oSelect.From(joinPedidoIns)
             oSelect.From(joinProveedor)
 
-            oSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-            oSelect.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Equal, New TValue(Param.Sucursal))
-            oSelect.Where(New TField("A", "Prov_Distribuye"), OperadoresFiltros.Equal, New TValue(1))
+            oSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            oSelect.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            oSelect.Where(New TField("A", "Prov_Distribuye"), OperadoresFiltros.Igual, New TValue(1))
             ' "PEN" lists approved orders with no date limit. Any other value lists received
             ' orders applied within the date range.
             If Param.Estado = "PEN" Then
-                oSelect.Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Equal, New TValue("AP"))
+                oSelect.Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             Else
-                oSelect.Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Equal, New TValue("RE"))
-                oSelect.Where(New TField("A", "Orden_Fecha_Aplica"), OperadoresFiltros.GreaterEqual, New TValue(Param.FechaDesde.Date))
+                oSelect.Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("RE"))
+                oSelect.Where(New TField("A", "Orden_Fecha_Aplica"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde.Date))
                 ' The upper bound is exclusive on the day after FechaHasta, so the whole last day
                 ' is included. For example, FechaHasta 10 Mar 15:00 becomes < 11 Mar 00:00.
-                oSelect.Where(New TField("A", "Orden_Fecha_Aplica"), OperadoresFiltros.Lesser, New TValue(Param.FechaHasta.Date.AddDays(1)))
+                oSelect.Where(New TField("A", "Orden_Fecha_Aplica"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.Date.AddDays(1)))
             End If
 
             ' Every non-aggregate column must be grouped. Both D and E are grouped because the
@@ -175,26 +175,26 @@ Partial Public Class TSugerido
     ''' </summary>
     Public Function ListarSugeridosMonitoreoDetalle(ByVal Param As ParamFilter, Optional ByVal pPendientesAplicacion As Boolean = False) As Boolean
         Try
-            Dim joinSuc As New TJoin(TTipoJoin._Left, "Sucursal", "B", True)
-            joinSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("B", "Emp_Id"))
-            joinSuc.Where(New TField("A", "Suc_id"), OperadoresFiltros.Equal, New TField("B", "Suc_id"))
+            Dim joinSuc As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
+            joinSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            joinSuc.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
 
             ' Only sub-order 1 of the CEDI ticket is joined. Rows without that header do not
             ' appear, even in the plain listing.
-            Dim joinCedi As New TJoin(TTipoJoin._Inner, "Boleta_Cedi_Encabezado", "C", True)
-            joinCedi.Where(New TField("A", "Emp_id"), OperadoresFiltros.Equal, New TField("C", "Emp_id"))
-            joinCedi.Where(New TField("A", "Suc_id"), OperadoresFiltros.Equal, New TField("C", "Suc_id"))
-            joinCedi.Where(New TField("A", "Pedido_id"), OperadoresFiltros.Equal, New TField("C", "Pedido_id"))
-            joinCedi.Where(New TField("C", "SubPedido_id"), OperadoresFiltros.Equal, New TValue(1))
+            Dim joinCedi As New TJoin(TTipoJoin.Inner, "Boleta_Cedi_Encabezado", "C", True)
+            joinCedi.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            joinCedi.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
+            joinCedi.Where(New TField("A", "Pedido_id"), OperadoresFiltros.Igual, New TField("C", "Pedido_id"))
+            joinCedi.Where(New TField("C", "SubPedido_id"), OperadoresFiltros.Igual, New TValue(1))
 
             ' A DI row without a Consecutivo is still Pendiente. Once a Consecutivo exists, it is
             ' pending application.
             Dim estadoDetallado As New TCase(Nothing, New TValue(TEstadoDetalle.PendienteApl))
-            estadoDetallado.AddWhen(New TField("C", "Consecutivo"), OperadoresFiltros.Is, New TValue(""), New TValue(TEstadoDetalle.Pendiente))
+            estadoDetallado.AddWhen(New TField("C", "Consecutivo"), OperadoresFiltros.Es_Nulo, New TValue(""), New TValue(TEstadoDetalle.Pendiente))
 
             ' MA rows count as received only when the branch entry ticket id is greater than 0.
             Dim estadoAuxManual As New TCase(Nothing, New TValue(TEstadoDetalle.ManualPendiente))
-            estadoAuxManual.AddWhen(New TField("A", "Boleta_Id_Suc_Entrada"), OperadoresFiltros.Greater, New TValue(0), New TValue(TEstadoDetalle.ManualRecibida))
+            estadoAuxManual.AddWhen(New TField("A", "Boleta_Id_Suc_Entrada"), OperadoresFiltros.Mayor, New TValue(0), New TValue(TEstadoDetalle.ManualRecibida))
 
             ' Unknown status codes map to -1. EstadoStr keeps the raw code beside the computed
             ' value.
@@ -217,15 +217,15 @@ Partial Public Class TSugerido
             oSelect.From(joinSuc)
             oSelect.From(joinCedi)
 
-            oSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-            oSelect.Where(New TField("A", "Cedi_ID"), OperadoresFiltros.Equal, New TValue(Param.Sucursal))
-            oSelect.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Equal, New TValue(Param.Bodega))
-            oSelect.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Equal, New TValue(Param.Id))
+            oSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            oSelect.Where(New TField("A", "Cedi_ID"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            oSelect.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(Param.Bodega))
+            oSelect.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' Keeps only DI rows that carry a Consecutivo. Any row returned means part of the
             ' distribution still waits to be applied.
             If pPendientesAplicacion Then
-                oSelect.Where(New TField("A", "Estado"), OperadoresFiltros.Equal, New TValue("DI"))
-                oSelect.Where(New TField("C", "Consecutivo"), OperadoresFiltros.Distinct, Nothing)
+                oSelect.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue("DI"))
+                oSelect.Where(New TField("C", "Consecutivo"), OperadoresFiltros.No_Es_Nulo, Nothing)
             End If
 
             If oSelect.Open Then
@@ -253,10 +253,10 @@ Partial Public Class TSugerido
 
             ' Parameters are positional: company, branch, warehouse, id. They must stay in the
             ' order the stored procedure declares.
-            oProc.Param(New TValue(Param.Empresa), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Sucursal), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Bodega), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Id), TTipoParamSP.Entrada)
+            oProc.Param(New TValue(Param.Empresa), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Sucursal), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Bodega), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Id), TTipoParamSP.Input)
 
             If Not oProc.Execute Then
                 Save_Msg(Me, oProc.MSG_Error, "Anular")
@@ -279,12 +279,12 @@ Partial Public Class TSugerido
             Dim oProc As New TStoreProcedure(_Transaccion.Conexion)
             oProc.SpName = "Com_Sugerido_Aplicar_Distribucion"
 
-            oProc.Param(New TValue(Param.Empresa), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Sucursal), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Bodega), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Id), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Usuario), TTipoParamSP.Entrada)
-            oProc.Param(New TValue(Param.Valor), TTipoParamSP.Entrada)
+            oProc.Param(New TValue(Param.Empresa), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Sucursal), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Bodega), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Id), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Usuario), TTipoParamSP.Input)
+            oProc.Param(New TValue(Param.Valor), TTipoParamSP.Input)
 
             If Not oProc.Execute Then
                 Save_Msg(Me, oProc.MSG_Error, "Aplicar")

@@ -61,7 +61,7 @@ Partial Public Class TSugerido
             Qry.From(New AccesoDatos.TFrom("Subcategoria_Articulo", "A", True))
             Qry.Where(New AccesoDatos.TField("A", "Emp_Id"), Igual, New AccesoDatos.TValue(Me._Cols.Emp_ID))
             Qry.Where(New AccesoDatos.TField("A", "Categoria_Id"), Igual, New AccesoDatos.TValue(pCat_Id))
-            Qry.OrdenBy("A", "Subcategoria_Nombre", WELVAVEX.AccesoDatos.TipoOrden.ASC)
+            Qry.OrdenBy("A", "Subcategoria_Nombre", WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
             If Me._ArtSubCat > 0 Then
                 Qry.Where(New AccesoDatos.TField("A", "Subcategoria_Id"), Igual, New AccesoDatos.TValue(Me._ArtSubCat))
             End If
@@ -99,8 +99,8 @@ Partial Public Class TSugerido
             vQry.Where(New AccesoDatos.TField("A", "Emp_Id"), Igual, New AccesoDatos.TValue(Me._Cols.Emp_ID))
             ' The branch list is always limited to the saved branch filter. It is not skipped when
             ' that filter is empty.
-            vQry.Where(New AccesoDatos.TField("A", "Suc_Id"), Contenido, New AccesoDatos.TConjunto(Me.ObtenerFiltros("Sucursales")))
-            vQry.OrdenBy("A", "Suc_Nombre", AccesoDatos.TipoOrden.ASC)
+            vQry.Where(New AccesoDatos.TField("A", "Suc_Id"), En, New AccesoDatos.TConjunto(Me.ObtenerFiltros("Sucursales")))
+            vQry.OrdenBy("A", "Suc_Nombre", AccesoDatos.TipoOrden.Ascendente)
             If vQry.Open Then
                 Me._Eof = IIf(vQry.RowCount <= 0, True, False)
                 Me.Clear()
@@ -117,8 +117,8 @@ Partial Public Class TSugerido
                     vQryProv.Selected(New AccesoDatos.TFormatIDNombre("A", "Prov_Id", "Prov_Nombre", "Nombre"))
                     vQryProv.From(New AccesoDatos.TFrom("Proveedor", "A", True))
                     vQryProv.Where(New AccesoDatos.TField("A", "Emp_Id"), Igual, New AccesoDatos.TValue(Me._Cols.Emp_ID))
-                    vQryProv.Where(New AccesoDatos.TField("A", "Prov_Id"), Contenido, New AccesoDatos.TConjunto(vCadena))
-                    vQryProv.OrdenBy("A", "Prov_Nombre", AccesoDatos.TipoOrden.ASC)
+                    vQryProv.Where(New AccesoDatos.TField("A", "Prov_Id"), En, New AccesoDatos.TConjunto(vCadena))
+                    vQryProv.OrdenBy("A", "Prov_Nombre", AccesoDatos.TipoOrden.Ascendente)
                     If vQryProv.Open Then
                         Me._Eof = IIf(vQryProv.RowCount <= 0, True, False)
                         vQryProv.Data.TableName = "Proveedores"
@@ -139,7 +139,7 @@ Partial Public Class TSugerido
                     vQryCat.Where(New AccesoDatos.TField("A", "Categoria_Id"), Igual, New AccesoDatos.TValue(Me._ArtCat))
                 End If
 
-                vQryCat.OrdenBy("A", "Categoria_Nombre", AccesoDatos.TipoOrden.ASC)
+                vQryCat.OrdenBy("A", "Categoria_Nombre", AccesoDatos.TipoOrden.Ascendente)
                 If vQryCat.Open Then
                     Me._Eof = IIf(vQryCat.RowCount <= 0, True, False)
                     vQryCat.Data.TableName = "Categorias"
@@ -157,9 +157,9 @@ Partial Public Class TSugerido
                 Me._CasaList = Me.ObtenerFiltros("Casas")
                 ' An empty brand filter lists every brand of the company.
                 If Me._CasaList <> "" Then
-                    vQryCasa.Where(New AccesoDatos.TField("A", "Casa_Id"), Contenido, New AccesoDatos.TConjunto(Me._CasaList))
+                    vQryCasa.Where(New AccesoDatos.TField("A", "Casa_Id"), En, New AccesoDatos.TConjunto(Me._CasaList))
                 End If
-                vQryCasa.OrdenBy("A", "Casa_Nombre", AccesoDatos.TipoOrden.ASC)
+                vQryCasa.OrdenBy("A", "Casa_Nombre", AccesoDatos.TipoOrden.Ascendente)
                 If vQryCasa.Open Then
                     Me._Eof = IIf(vQryCasa.RowCount <= 0, True, False)
                     vQryCasa.Data.TableName = "Casas"
@@ -327,8 +327,8 @@ Partial Public Class TSugerido
 
             ' Sorting by supplier and then by discount definition keeps each supplier's discounts
             ' together and in a stable order.
-            vQry.OrdenBy("A", "Prov_Id", AccesoDatos.TipoOrden.ASC)
-            vQry.OrdenBy("C", "DefDesc_Id", AccesoDatos.TipoOrden.ASC)
+            vQry.OrdenBy("A", "Prov_Id", AccesoDatos.TipoOrden.Ascendente)
+            vQry.OrdenBy("C", "DefDesc_Id", AccesoDatos.TipoOrden.Ascendente)
 
             If vQry.Open Then
                 Me._Data.Tables.Add(vQry.Data)

@@ -111,7 +111,7 @@ Partial Public Class TSugerido
         .Table = vNameTableTemp
         .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TValue(" debe indicar el artículo."), " "), " "))
         ' No MsgError filter is needed here because every row still has an empty message.
-        .Where(New TField("Cod_Articulo"), OperadoresFiltros._Igual, New TValue(""))
+        .Where(New TField("Cod_Articulo"), OperadoresFiltros.Igual, New TValue(""))
         If Not .Execute Then Throw New Exception(.MSG_Error)
       End With
 
@@ -119,24 +119,24 @@ Partial Public Class TSugerido
       With New TUpdate(_Transaccion.Conexion)
         .Table = vNameTableTemp
         .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(" excede los 25 caracteres."), " "), " "), " "), " "))
-        .Where(New TField("Len(Cod_Articulo)"), OperadoresFiltros._Mayor, New TValue(25))
-        .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+        .Where(New TField("Len(Cod_Articulo)"), OperadoresFiltros.Mayor, New TValue(25))
+        .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
         If Not .Execute Then Throw New Exception(.MSG_Error)
       End With
 
       Dim vJoin As TJoin
 
       ' Verifica si es un Articulo que fue remplazado por un Equivalente y actualiza el Id
-      vJoin = New TJoin(TTipoJoin._Interno, "Articulo_Equivalente", "B", True)
-      vJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-      vJoin.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros._Igual, New TField("A", "Cod_Articulo"))
+      vJoin = New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "B", True)
+      vJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+      vJoin.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.Igual, New TField("A", "Cod_Articulo"))
 
       With New TUpdate(_Transaccion.Conexion)
         .Table = vNameTableTemp
         .SetValue("Articulo_Id", New TField("B", "Articulo_Id"))
         .From(New TFrom(vNameTableTemp, "A", True))
         .From(vJoin)
-        .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+        .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
         If Not .Execute Then Throw New Exception(.MSG_Error)
       End With
 
@@ -145,34 +145,34 @@ Partial Public Class TSugerido
       If pTipoProv = 1 Then
         ' Validación de Articulos que no son distribuidos por el Cedi
 
-        Dim vJoinCedi As New TJoin(TTipoJoin._Interno, "Articulo", "B", True)
-        vJoinCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        vJoinCedi.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        Dim vJoinCedi As New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
+        vJoinCedi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        vJoinCedi.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
         With New TUpdate(_Transaccion.Conexion)
           .Table = vNameTableTemp
           .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(", no es distribuido por el CEDI."), " "), " "), " "), " "))
           .From(New TFrom(vNameTableTemp, "A", True))
           .From(vJoinCedi)
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-          .Where(New TField("Articulo_Distribucion_CEDI"), OperadoresFiltros._Igual, New TValue(False))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+          .Where(New TField("Articulo_Distribucion_CEDI"), OperadoresFiltros.Igual, New TValue(False))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
       End If
 
       ' Cod_Articulo debe existir
 
-      vJoin = New TJoin(TTipoJoin._Izquierda, "Articulo", "B", True)
-      vJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-      vJoin.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+      vJoin = New TJoin(TTipoJoin.Left, "Articulo", "B", True)
+      vJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+      vJoin.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
       With New TUpdate(_Transaccion.Conexion)
         .Table = vNameTableTemp
         .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(" no existe."), " "), " "), " "), " "))
         .From(New TFrom(vNameTableTemp, "A", True))
         .From(vJoin)
-        .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-        .Where(New TField("B", "Emp_Id"), OperadoresFiltros._EsNulo, New TValue("NULL"))
+        .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+        .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
         If Not .Execute Then Throw New Exception(.MSG_Error)
       End With
 
@@ -191,8 +191,8 @@ Partial Public Class TSugerido
         .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(" ó su equivalente se encuentra mas de una vez en el archivo."), " "), " "), " "), " "))
         .From(New TFrom(vNameTableTemp, "A", True))
         .From(New TFrom(vQry, "TMP"))
-        .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("TMP", "Articulo_Id"))
+        .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
         If Not .Execute Then Throw New Exception(.MSG_Error)
       End With
 
@@ -200,15 +200,15 @@ Partial Public Class TSugerido
 
         ' Articulo debe pertenecer a los Proveedores Seleccionados, Extranjero o Nacional
 
-        Dim vJoinAxP As New TJoin(TTipoJoin._Interno, "Articulo_x_Proveedor", "B", True)
+        Dim vJoinAxP As New TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor", "B", True)
 
-        vJoinAxP.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-        vJoinAxP.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+        vJoinAxP.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        vJoinAxP.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-        Dim vJoinPxCxC As New TJoin(TTipoJoin._Interno, "Proveedor", "C", True)
+        Dim vJoinPxCxC As New TJoin(TTipoJoin.Inner, "Proveedor", "C", True)
 
-        vJoinPxCxC.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-        vJoinPxCxC.Where(New TField("B", "Prov_Id"), OperadoresFiltros._Igual, New TField("C", "Prov_Id"))
+        vJoinPxCxC.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+        vJoinPxCxC.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("C", "Prov_Id"))
 
         Dim vQryInt As New TQuery(_Transaccion.Conexion)
         vQryInt.Selected(New TField("B", "Articulo_Id"))
@@ -220,13 +220,13 @@ Partial Public Class TSugerido
 
         ' Type 2 takes national suppliers (Prov_Extranjero 0) and type 3 takes foreign ones (1).
         ' Only suppliers listed in pProveedores are considered.
-        vQryInt.Where(New TField("C", "Prov_Extranjero"), OperadoresFiltros._Igual, New TValue(IIf(pTipoProv = 2, 0, 1)))
-        vQryInt.Where(New TField("C", "Prov_Id"), OperadoresFiltros._En, New TConjunto(pProveedores))
+        vQryInt.Where(New TField("C", "Prov_Extranjero"), OperadoresFiltros.Igual, New TValue(IIf(pTipoProv = 2, 0, 1)))
+        vQryInt.Where(New TField("C", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pProveedores))
 
 
-        Dim vJoinAxP2 As New TJoin(TTipoJoin._Interno, vQryInt, "B")
+        Dim vJoinAxP2 As New TJoin(TTipoJoin.Inner, vQryInt, "B")
 
-        vJoinAxP2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+        vJoinAxP2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
         ' There is no MsgError filter, so rows already in error may still get a supplier and cost.
         With New TUpdate(_Transaccion.Conexion)
@@ -250,9 +250,9 @@ Partial Public Class TSugerido
 
           .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(" no está asociado a ninguno de los proveedores seleccionados."), " "), " "), " "), " "))
           .From(New TFrom(vNameTableTemp, "A", True))
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
           ' Prov_Id still at 0 means the update above found no selected supplier for the article.
-          .Where(New TField("A", "Prov_Id"), OperadoresFiltros._Igual, New TValue(0))
+          .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(0))
 
           If Not .Execute Then Throw New Exception(.MSG_Error)
 
@@ -265,10 +265,10 @@ Partial Public Class TSugerido
 
           .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Cod_Articulo"), New TValue(" tiene costo menor o igual a 0."), " "), " "), " "), " "))
           .From(New TFrom(vNameTableTemp, "A", True))
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
           ' Rows without a supplier were flagged just above, so this reaches only rows with an
           ' assigned supplier whose cost is zero or negative.
-          .Where(New TField("A", "Prov_Costo"), OperadoresFiltros._Menor_o_Igual, New TValue(0))
+          .Where(New TField("A", "Prov_Costo"), OperadoresFiltros.MenorOIgual, New TValue(0))
 
           If Not .Execute Then Throw New Exception(.MSG_Error)
 
@@ -279,7 +279,7 @@ Partial Public Class TSugerido
       With New TQuery(_Transaccion.Conexion)
         .Selected(New TField("T", "MsgError", "Errores"))
         .From(New TFrom(vNameTableTemp, "T", True))
-        .Where(New TField("MsgError"), OperadoresFiltros._Distinto, New TValue(""))
+        .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
         ' The detail stage runs only when no article row failed.
         If .Open AndAlso (.Data.Rows.Count > 0) Then
@@ -328,13 +328,13 @@ Partial Public Class TSugerido
           If Not IsNothing(vCampo) Then
 
 
-            Dim vJoinPxS As New TJoin(TTipoJoin._Interno, "Parametro_Sucursal", "B", True)
-            vJoinPxS.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
+            Dim vJoinPxS As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "B", True)
+            vJoinPxS.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             ' The join has no condition on A, so it acts only as a filter. A branch with no
             ' Bodega_RecepcionMercaderia parameter yields no rows and is left out of the detail
             ' without an error. Parametro_Valor becomes the row's Bodega_Id.
-            vJoinPxS.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TValue(vCampo.Replace("SUC_", "")))
-            vJoinPxS.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros._Igual, New TValue("Bodega_RecepcionMercaderia"))
+            vJoinPxS.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(vCampo.Replace("SUC_", "")))
+            vJoinPxS.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
 
 
             With vQryIndex
@@ -376,8 +376,8 @@ Partial Public Class TSugerido
           ' convert fail the whole statement.
           .SetValue("Cantidad", New TValue("0"))
           .SetValue("MsgError", New TConcat(New TValue("El valor esta blanco para cantidad del artículo "), New TConcat(New TField("Articulo_Id"), New TConcat(New TValue(" en la sucursal "), New TConcat(New TConvertToString(New TField("Suc_Id")), New TValue(" ."), " "), " "), " "), " "))
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-          .Where(New TField("Cantidad"), OperadoresFiltros._Igual, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+          .Where(New TField("Cantidad"), OperadoresFiltros.Igual, New TValue(""))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -389,8 +389,8 @@ Partial Public Class TSugerido
           ' fail on these rows.
           .SetValue("Cantidad", New TValue("0"))
           .SetValue("MsgError", New TConcat(New TValue("El valor no es numérico para cantidad del artículo "), New TConcat(New TField("Articulo_Id"), New TConcat(New TValue(" en la sucursal "), New TConcat(New TConvertToString(New TField("Suc_Id")), New TValue(" ."), " "), " "), " "), " "))
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-          .Where(New TField("Isnumeric(Cantidad)"), OperadoresFiltros._Igual, New TValue(0))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+          .Where(New TField("Isnumeric(Cantidad)"), OperadoresFiltros.Igual, New TValue(0))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -398,48 +398,48 @@ Partial Public Class TSugerido
         With New TUpdate(_Transaccion.Conexion)
           .Table = vNameTableTempFinal
           .SetValue("MsgError", New TConcat(New TValue("El valor es menor a cero para cantidad del artículo "), New TConcat(New TField("Articulo_Id"), New TConcat(New TValue(" en la sucursal "), New TConcat(New TConvertToString(New TField("Suc_Id")), New TValue(" ."), " "), " "), " "), " "))
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
           ' decimal(12,3) holds up to nine integer digits and three decimals, so "12.5" becomes
           ' 12.500. A quantity above 999999999.999 overflows, the statement throws and the method
           ' returns False.
-          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros._Menor, New TValue(0))
+          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros.Menor, New TValue(0))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
         ' El Artículo debe estar asociado a la Sucursal y Activo
-        Dim vJoinSucursal As New TJoin(TTipoJoin._Interno, "Articulo_x_Sucursal", "B", True)
-        vJoinSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-        vJoinSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-        vJoinSucursal.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+        Dim vJoinSucursal As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
+        vJoinSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        vJoinSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+        vJoinSucursal.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
         With New TUpdate(_Transaccion.Conexion)
           .Table = vNameTableTempFinal
           .SetValue("MsgError", New TConcat(New TValue("El artículo "), New TConcat(New TField("A", "Articulo_Id"), New TConcat(New TValue(" no esta activo para la sucursal "), New TConcat(New TConvertToString(New TField("A", "Suc_Id")), New TValue(" ."), " "), " "), " "), " "))
           .From(New TFrom(vNameTableTempFinal, "A", True))
           .From(vJoinSucursal)
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
           ' Zero quantities skip the branch and warehouse checks. Because the join is inner, an
           ' article with no Articulo_x_Sucursal row is not matched and is not flagged here.
-          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros._Mayor, New TValue(0))
-          .Where(New TField("AxS_Activo"), OperadoresFiltros._Igual, New TValue(0))
+          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros.Mayor, New TValue(0))
+          .Where(New TField("AxS_Activo"), OperadoresFiltros.Igual, New TValue(0))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
         ' El Artículo debe estar asociado a la Sucursal-Bodega y Activo
-        Dim vJoinBodega As New TJoin(TTipoJoin._Interno, "Articulo_x_Bodega", "B", True)
-        vJoinBodega.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-        vJoinBodega.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-        vJoinBodega.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TField("B", "Bodega_Id"))
-        vJoinBodega.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+        Dim vJoinBodega As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "B", True)
+        vJoinBodega.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        vJoinBodega.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+        vJoinBodega.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
+        vJoinBodega.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
         With New TUpdate(_Transaccion.Conexion)
           .Table = vNameTableTempFinal
           .SetValue("MsgError", New TConcat(New TValue("El artículo "), New TConcat(New TField("A", "Articulo_Id"), New TConcat(New TValue(" no esta activo para la bodega "), New TConcat(New TConvertToString(New TField("A", "Bodega_Id")), New TValue(" ."), " "), " "), " "), " "))
           .From(New TFrom(vNameTableTempFinal, "A", True))
           .From(vJoinBodega)
-          .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros._Mayor, New TValue(0))
-          .Where(New TField("AxB_Activo"), OperadoresFiltros._Igual, New TValue(0))
+          .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+          .Where(New TField("convert(decimal (12, 3), Cantidad)"), OperadoresFiltros.Mayor, New TValue(0))
+          .Where(New TField("AxB_Activo"), OperadoresFiltros.Igual, New TValue(0))
           If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -447,16 +447,16 @@ Partial Public Class TSugerido
         If pTipoProv = 1 Then
 
           ' Carga el Id del Proveedor del Cedi
-          Dim vJoinPxCxC As New TJoin(TTipoJoin._Interno, "Sucursal", "B", True)
+          Dim vJoinPxCxC As New TJoin(TTipoJoin.Inner, "Sucursal", "B", True)
 
-          vJoinPxCxC.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-          vJoinPxCxC.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+          vJoinPxCxC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+          vJoinPxCxC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-          Dim vJoinCxC As New TJoin(TTipoJoin._Interno, "Proveedor_Cedi_x_Cadena", "C", True)
+          Dim vJoinCxC As New TJoin(TTipoJoin.Inner, "Proveedor_Cedi_x_Cadena", "C", True)
 
-          vJoinCxC.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-          vJoinCxC.Where(New TField("C", "Cedi_Id"), OperadoresFiltros._Igual, New TValue(pCedi_Id))
-          vJoinCxC.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TField("C", "Cadena_Id"))
+          vJoinCxC.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+          vJoinCxC.Where(New TField("C", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(pCedi_Id))
+          vJoinCxC.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
 
 
           ' For this type, detail rows arrive with Prov_Id 0, because the supplier step in the
@@ -480,8 +480,8 @@ Partial Public Class TSugerido
 
             .SetValue("MsgError", New TConcat(New TValue("En la sucursal "), New TConcat(New TConvertToString(New TField("A", "Suc_Id")), New TValue(" no se pudo determinar el proveedor relacionado al cedi."), " "), " "))
             .From(New TFrom(vNameTableTempFinal, "A", True))
-            .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros._Igual, New TValue(0))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(0))
 
             If Not .Execute Then Throw New Exception(.MSG_Error)
 
@@ -492,22 +492,22 @@ Partial Public Class TSugerido
           With New TQuery(_Transaccion.Conexion)
             .Selected(New TField("Parametro_Valor"))
             .From(New TFrom("Parametro_Sucursal", True))
-            .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-            .Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pCedi_Id))
-            .Where(New TField("Parametro_Nombre"), OperadoresFiltros._Igual, New TValue("Bodega_Facturacion"))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pCedi_Id))
+            .Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
             If .Open AndAlso .RowCount > 0 Then vBodega_Cedi = CInt(.Data.Rows(0)("Parametro_Valor"))
           End With
 
           'El Articulo debe estar asociado al Cedi
 
 
-          Dim vJoin2 As New TJoin(TTipoJoin._Izquierda, "Articulo_x_Bodega", "B", True)
+          Dim vJoin2 As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B", True)
           ' Left join: a null B.Emp_Id means the article has no Articulo_x_Bodega row at the CEDI
           ' billing warehouse. There is no Cantidad filter, so zero-quantity rows are checked too.
-          vJoin2.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-          vJoin2.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pCedi_Id))
-          vJoin2.Where(New TField("B", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(vBodega_Cedi))
-          vJoin2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+          vJoin2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+          vJoin2.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pCedi_Id))
+          vJoin2.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(vBodega_Cedi))
+          vJoin2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
 
           With New TUpdate(_Transaccion.Conexion)
@@ -515,8 +515,8 @@ Partial Public Class TSugerido
             .SetValue("MsgError", New TConcat(New TValue("El artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" no esta asociado al CEDI "), " "), " "))
             .From(New TFrom(vNameTableTempFinal, "A", True))
             .From(vJoin2)
-            .Where(New TField("MsgError"), OperadoresFiltros._Igual, New TValue(""))
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._EsNulo, New TValue("NULL"))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
             If Not .Execute Then Throw New Exception(.MSG_Error)
           End With
 
@@ -525,7 +525,7 @@ Partial Public Class TSugerido
         With New TQuery(_Transaccion.Conexion)
           .Selected(New TField("T", "MsgError", "Errores"))
           .From(New TFrom(vNameTableTempFinal, "T", True))
-          .Where(New TField("MsgError"), OperadoresFiltros._Distinto, New TValue(""))
+          .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
           If .Open AndAlso (.Data.Rows.Count > 0) Then
             .Data.TableName = "Error"
@@ -546,7 +546,7 @@ Partial Public Class TSugerido
 
           .Selected(New TField("T", "Prov_Id", "Proveedor"))
           .From(New TFrom(vNameTableTemp, "T", True))
-          .Where(New TField("T", "Prov_Id"), OperadoresFiltros._Distinto, New TValue(0))
+          .Where(New TField("T", "Prov_Id"), OperadoresFiltros.Diferente, New TValue(0))
           .GroupBy("T", "Prov_Id")
 
           If .Open Then

@@ -111,19 +111,19 @@ Partial Public Class TSugerido
             If qUpdateCxc.Execute = False Then Throw New Exception(qUpdateCxc.MSG_Error)
 
             '''''''''''''''''''''''''''''actualizar bodega ordenadora"
-            Dim qJBodegaOrdenador As New TJoin(TTipoJoin.LeftJoin, "Parametro_Sucursal", "PS", True)
+            Dim qJBodegaOrdenador As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "PS", True)
             ' The staging CEDI_Id is matched as a branch, and its Bodega_Facturacion parameter
             ' gives the warehouse to read CEDI stock from.
             qJBodegaOrdenador.Where(New TField("Tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("PS", "Emp_Id"))
             qJBodegaOrdenador.Where(New TField("Tmp", "CEDI_Id"), OperadoresFiltros.Igual, New TField("PS", "Suc_Id"))
             qJBodegaOrdenador.Where(New TField("PS", "Parametro_nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
 
-            Dim qJBodega As New TJoin(TTipoJoin.LeftJoin, "Bodega", "B", True)
+            Dim qJBodega As New TJoin(TTipoJoin.Left, "Bodega", "B", True)
             qJBodega.Where(New TField("PS", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             qJBodega.Where(New TField("PS", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             qJBodega.Where(New TField("PS", "Parametro_Valor"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
-            Dim qJArt As New TJoin(TTipoJoin.LeftJoin, "Articulo", "ART", True)
+            Dim qJArt As New TJoin(TTipoJoin.Left, "Articulo", "ART", True)
             qJArt.Where(New TField("Tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("ART", "Emp_Id"))
             qJArt.Where(New TField("Tmp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("ART", "Articulo_Id"))
 
@@ -159,12 +159,12 @@ Partial Public Class TSugerido
 
             ''''''''''''''''''''''''estraer existencia cedi padre e hijo
 
-            Dim qJSugDet As New TJoin(TTipoJoin.LeftJoin, pTablaDetalle, "Tmp", True)
+            Dim qJSugDet As New TJoin(TTipoJoin.Left, pTablaDetalle, "Tmp", True)
             qJSugDet.Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TField("Tmp", "Emp_Id"))
             qJSugDet.Where(New TField("SD", "Suc_Id"), OperadoresFiltros.Igual, New TField("Tmp", "Suc_Id"))
             qJSugDet.Where(New TField("SD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("Tmp", "Articulo_Id"))
 
-            Dim qJAxb As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "AxB", True)
+            Dim qJAxb As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
             qJAxb.Where(New TField("Tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
             qJAxb.Where(New TField("Tmp", "CEDI_Id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
             qJAxb.Where(New TField("Tmp", "Bodega_Id"), OperadoresFiltros.Igual, New TField("AxB", "Bodega_Id"))
@@ -254,24 +254,24 @@ Partial Public Class TSugerido
             If Col.TipoProveedor <> 3 Then
 
                 Dim qSelectPrecio As New TQuery(_Transaccion.Conexion)
-                Dim Jarts As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "B", True)
+                Dim Jarts As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "B", True)
                 Jarts.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 Jarts.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
                 Jarts.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-                Dim qJImp As New TJoin(TTipoJoin.LeftJoin, "Impuesto_Articulo", "C", True)
+                Dim qJImp As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "C", True)
                 qJImp.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 qJImp.Where(New TField("C", "Articulo_ID"), OperadoresFiltros.Igual, New TField("A", "Articulo_ID"))
                 ' Tax rows with Impuesto_Id 0 are ignored.
-                qJImp.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros.NoIgual, New TValue(0))
+                qJImp.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
-                Dim qJImpuest As New TJoin(TTipoJoin.LeftJoin, "Impuesto_Sucursal", "D", True)
+                Dim qJImpuest As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "D", True)
                 qJImpuest.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 qJImpuest.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("D", "Impuesto_Id"))
                 qJImpuest.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 qJImpuest.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
-                Dim qJDet As New TJoin(TTipoJoin.LeftJoin, "Sugerido_Detalle", "DET", True)
+                Dim qJDet As New TJoin(TTipoJoin.Left, "Sugerido_Detalle", "DET", True)
                 qJDet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("DET", "Emp_Id"))
                 qJDet.Where(New TField("B", "Sugerido_ID"), OperadoresFiltros.Igual, New TField("DET", "Sugerido_ID"))
                 qJDet.Where(New TField("B", "Articulo_ID"), OperadoresFiltros.Igual, New TField("DET", "Articulo_ID"))

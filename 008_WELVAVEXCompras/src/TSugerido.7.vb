@@ -181,7 +181,7 @@ Partial Public Class TSugerido
             ' Codes found as an Equivalente_Id are replaced by their main Articulo_Id. With an
             ' inner join, codes that have no equivalent keep the Cod_Articulo copied by the
             ' previous Update.
-            Dim _Join1 As New TJoin(TTipoJoin.Normal, "Articulo_Equivalente", "B", True)
+            Dim _Join1 As New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "B", True)
             _Join1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             _Join1.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.Igual, New TField("A", "Cod_Articulo"))
 
@@ -306,7 +306,7 @@ Partial Public Class TSugerido
          ' The branch and warehouse filters sit in the join rather than the Where. This way
          ' articles with no row in that branch and warehouse still come back, with 0 in the third
          ' column.
-         Dim _Join1 As New TJoin(TTipoJoin.Izquierdo, "Articulo_x_Bodega", "B", True)
+         Dim _Join1 As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B", True)
          _Join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
          _Join1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
          _Join1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
@@ -320,7 +320,7 @@ Partial Public Class TSugerido
             .From(New TFrom("Articulo", "A", True))
             .From(_Join1)
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
 
             If .Open Then
                ' Clear discards earlier results, and callers read this single table from _Data.
@@ -377,7 +377,7 @@ Partial Public Class TSugerido
 
             .From(New TFrom("Articulo", "A", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjunto(pArticulos))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
 
             If .Open Then
                Clear()

@@ -36,7 +36,7 @@ Partial Public Class TSugerido
             L1.Selected(New TField("A", "Email_Html", "Html"))
             L1.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             L1.From(New TFrom("EsquemaEmail", "A", True))
-            L1.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual_a, New TValue(_Cols.Sugerido_Tipo))
+            L1.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_Tipo))
 
             ' Sections concatenate in section order, then position within a section, so the stored
             ' numbering decides the layout of the mail.

@@ -433,7 +433,7 @@ Partial Public Class TSugerido
             qry = New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
             qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_ID", "Sugerido"))
             ' The creation date is returned as day-month-year text under the column "Fecha".
-            qry.Selected(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.DiaMesAño, "Fecha"))
+            qry.Selected(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.ddMMYYYY, "Fecha"))
             qry.Selected(c1)
 
             qry.From(New WELVAVEX.AccesoDatos.TFrom("Sugerido_Encabezado", "A", True))
@@ -441,8 +441,8 @@ Partial Public Class TSugerido
             qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Centro_Compras"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.CentroCompra))
             ' Both date bounds are inclusive. If Sugerido_Fecha_Crea stores a time of day, rows
             ' from later on the FechaHasta day depend on the time part of that bound.
-            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayor_igual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
-            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor_igual, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaDesde))
+            qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Fecha_Crea"), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(Param.FechaHasta))
             ' "TO" means all states, so no state filter is added.
             If Param.Estado <> "TO" Then
                 qry.Where(New WELVAVEX.AccesoDatos.TField("A", "Sugerido_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.Estado))

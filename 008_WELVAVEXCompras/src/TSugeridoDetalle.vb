@@ -564,7 +564,7 @@ Public Class TSugeridoDetalle
                     Qry.Selected(New TSum(New TField("A", "Cantidad"), "Cantidad"))
                     ' Cost per group is the sum of Costo * Cantidad. Example: lines of 10
                     ' units at 2.5 and 4 units at 5 give 45.
-                    Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
+                    Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Mult, New TField("A", "Cantidad")), "Costo"))
                     Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                     Qry.From(New TFrom("Sucursal", "B", True))
                     Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
@@ -582,7 +582,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TField("B", "Suc_id", "Prov_id"))
                         Qry.Selected(New TCount(New TField("Distinct A", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("A", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Mult, New TField("A", "Cantidad")), "Costo"))
                         Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                         ' The left join keeps lines whose supplier has no match. The case then
                         ' shows them as "Sin Asignar" instead of dropping them.
@@ -592,7 +592,7 @@ Public Class TSugeridoDetalle
                         Qry.From(JnProv)
                         Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
                         Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
-                        Qry.OrdenBy("", "Ubicación", TipoOrden.Asc)
+                        Qry.OrdenBy("", "Ubicación", TipoOrden.Ascendente)
                     Else
                         Dim CaseProveedor As New TCase(New TIsNull(New TField("B", "Prov_Nombre", ""), New TValue("")), New TField("B", "Prov_Nombre"), "Ubicación")
                         CaseProveedor.AddWhen(New TValue(""), New TValue("Sin Asignar"))
@@ -600,7 +600,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TField("B", "Prov_id", "Prov_id"))
                         Qry.Selected(New TCount(New TField("Distinct A", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("A", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Por, New TField("A", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("A", "Costo"), OperacionExp.Mult, New TField("A", "Cantidad")), "Costo"))
                         Qry.From(New TFrom("Sugerido_Detalle", "A", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Proveedor", "B", True)
                         JnProv.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -608,7 +608,7 @@ Public Class TSugeridoDetalle
                         Qry.From(JnProv)
                         Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
                         Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
-                        Qry.OrdenBy("", "Ubicación", TipoOrden.Asc)
+                        Qry.OrdenBy("", "Ubicación", TipoOrden.Ascendente)
                     End If
                 Case 2
                     If pEsTipoCEDI Then
@@ -619,7 +619,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TConcat(New TField("A", "Suc_Nombre"), CaseProveedor, "Ubicación", "/"))
                         Qry.Selected(New TCount(New TField("Distinct B", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("B", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Por, New TField("B", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Mult, New TField("B", "Cantidad")), "Costo"))
 
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
@@ -638,7 +638,7 @@ Public Class TSugeridoDetalle
                         Qry.Selected(New TConcat(New TField("A", "Suc_Nombre"), CaseProveedor, "Ubicación", "/"))
                         Qry.Selected(New TCount(New TField("Distinct B", "Articulo_Id"), "Artículos"))
                         Qry.Selected(New TSum(New TField("B", "Cantidad"), "Cantidad"))
-                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Por, New TField("B", "Cantidad")), "Costo"))
+                        Qry.Selected(New TSum(New TExpOperation(New TField("B", "Costo"), OperacionExp.Mult, New TField("B", "Cantidad")), "Costo"))
                         Qry.From(New TFrom("Sucursal", "A", True))
                         Qry.From(New TFrom("Sugerido_Detalle", "B", True))
                         Dim JnProv As New TJoin(TTipoJoin.Left, "Proveedor", "C", True)
@@ -769,7 +769,7 @@ Public Class TSugeridoDetalle
             Qry.From(New TFrom("Proveedor", "B", True))
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
             Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
-            Qry.Where(New TField("A", "Prov_Id"), OperadoresFiltros.In, New TConjunto(ObtenerProveedores))
+            Qry.Where(New TField("A", "Prov_Id"), OperadoresFiltros.En, New TConjunto(ObtenerProveedores))
             Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
@@ -805,7 +805,7 @@ Public Class TSugeridoDetalle
                 Qry.From(New TFrom("Proveedor", "B", True))
                 Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
                 Qry.Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_ID))
-                Qry.Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.In, New TConjunto(ProvsID))
+                Qry.Where(New TField("A", "Proveedor_Id"), OperadoresFiltros.En, New TConjunto(ProvsID))
                 Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Proveedor_Id"))
                 Qry.Where(New TField("B", "Prov_Extranjero"), OperadoresFiltros.Igual, New TValue(1))
                 If Qry.Open Then
@@ -874,8 +874,8 @@ Public Class TSugeridoDetalle
             Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXP", "Emp_Id"))
             Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("AXP", "Prov_Id"))
             Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXP", "Articulo_Id"))
-            Qry.OrdenBy("P", "Prov_Nombre", TipoOrden.Asc)
-            Qry.OrdenBy("B", "Bonificacion_Cantidad", TipoOrden.Asc)
+            Qry.OrdenBy("P", "Prov_Nombre", TipoOrden.Ascendente)
+            Qry.OrdenBy("B", "Bonificacion_Cantidad", TipoOrden.Ascendente)
             If Qry.Open Then
                 Me.Clear()
                 _Data.Tables.Add(Qry.Data)
@@ -974,8 +974,8 @@ Public Class TSugeridoDetalle
             QryProvFecha.Where(New TField("D", "DefDesc_Aplica_Fecha"), OperadoresFiltros.Igual, New TValue(1))
             ' Today's date comes from the database server as yyyymmdd (SQL Server style 112).
             ' Both bounds are inclusive, so a discount dated from today through today applies.
-            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.Menor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
-            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TField("Convert(varchar(12),getdate(),112)"))
+            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TField("Convert(varchar(12),getdate(),112)"))
+            QryProvFecha.Where(New TField("A", "Detalle_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(varchar(12),getdate(),112)"))
             QryProvFecha.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_ID))
             QryProvFecha.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Agencia_ID))
             QryProvFecha.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_ID))
@@ -1042,7 +1042,7 @@ Public Class TSugeridoDetalle
                 Ins.Into("Articulo_Id", New TValue(_Cols.Articulo_ID))
                 Ins.Into("DefDesc_Id", New TField("A", "DefDesc_Id"))
                 Ins.Into("Detalle_Desc_Porc", New TField("A", "Detalle_Porcentaje"))
-                Ins.Into("Detalle_Desc_Monto", New TExpOperation(New TValue(Costo), OperacionExp.Por, New TExpOperation(New TField("A", "Detalle_Porcentaje"), OperacionExp.Dividir, New TValue(100))))
+                Ins.Into("Detalle_Desc_Monto", New TExpOperation(New TValue(Costo), OperacionExp.Mult, New TExpOperation(New TField("A", "Detalle_Porcentaje"), OperacionExp.Div, New TValue(100))))
                 Ins.From(New TFrom(QryUnion, "A"))
                 If Not Ins.Execute Then
                     Throw New Exception(Ins.MSG_Error)

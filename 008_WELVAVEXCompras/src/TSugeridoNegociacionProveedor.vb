@@ -70,9 +70,9 @@ Public Class TSugeridoNegociacionProveedor
             SqlUpdate.SetValue("Sugerido_Dias_Descuento_Financiero", New TValue(_Cols.Dias_Descuento_Financiero))
 
 
-            SqlUpdate.Where(New TField("Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SqlUpdate.Where(New TField("Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
-            SqlUpdate.Where(New TField("Prov_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Prov_id))
+            SqlUpdate.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SqlUpdate.Where(New TField("Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_id))
+            SqlUpdate.Where(New TField("Prov_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_id))
 
             If (Not SqlUpdate.Execute()) Then
                 Me._MsgError = SqlUpdate.MSG_Error
@@ -99,9 +99,9 @@ Public Class TSugeridoNegociacionProveedor
             SqlDelete.Table = "Sugerido_Negociacion_Proveedor"
 
             ' All three filters must stay, or the delete reaches other suppliers, suggestions or companies.
-            SqlDelete.Where(New TField("Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SqlDelete.Where(New TField("Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
-            SqlDelete.Where(New TField("Prov_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Prov_id))
+            SqlDelete.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SqlDelete.Where(New TField("Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_id))
+            SqlDelete.Where(New TField("Prov_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_id))
 
 
             If (Not SqlDelete.Execute()) Then
@@ -138,9 +138,9 @@ Public Class TSugeridoNegociacionProveedor
 
             SqlSelect.From(New TFrom("Sugerido_Negociacion_Proveedor", "A", True))
 
-            SqlSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SqlSelect.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
-            SqlSelect.Where(New TField("A", "Prov_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Prov_id))
+            SqlSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SqlSelect.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_id))
+            SqlSelect.Where(New TField("A", "Prov_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_id))
 
             If (Not SqlSelect.Open()) Then
                 Me._MsgError = SqlSelect.MSG_Error
@@ -193,8 +193,8 @@ Public Class TSugeridoNegociacionProveedor
 
             SqlSelect.From(New TFrom("Sugerido_Negociacion_Proveedor", "A", True))
 
-            SqlSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SqlSelect.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Sugerido_id))
+            SqlSelect.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SqlSelect.Where(New TField("A", "Sugerido_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Sugerido_id))
 
             If (Not SqlSelect.Open()) Then
                 Me._MsgError = SqlSelect.MSG_Error

@@ -634,8 +634,8 @@ Public Class TRecurso
             ' The current log entry is one whose state is neither 4 nor 6. If several match, the
             ' first row returned is used. The number is padded to four digits, for example 7 gives
             ' "#0007".
-            Sentencia.Where(New TField("Recurso_Estado"), OperadoresFiltros.DISTINTO, New TValue(4))
-            Sentencia.Where(New TField("Recurso_Estado"), OperadoresFiltros.DISTINTO, New TValue(6))
+            Sentencia.Where(New TField("Recurso_Estado"), OperadoresFiltros.Diferente, New TValue(4))
+            Sentencia.Where(New TField("Recurso_Estado"), OperadoresFiltros.Diferente, New TValue(6))
 
             If Sentencia.Open Then
                 If Sentencia.RowCount > 0 Then
@@ -1066,9 +1066,9 @@ Public Class TRecurso
             sQL.Where(New TField("Usuario_Id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Usuario_id_Actual))
             ' Both sides are turned into yyyy-MM-dd text. In that form text order matches date
             ' order, so ">=" today finds any login from today onward, whatever the time of day.
-            sQL.Where(New TDateTOString(New TField("Bitacora_Fecha"), FormatoFechas.yyyy_MM_dd),
-                      OperadoresFiltros.MAYOR_IGUAL,
-                      New TDateTOString(New TValue(Now), FormatoFechas.yyyy_MM_dd))
+            sQL.Where(New TDateTOString(New TField("Bitacora_Fecha"), FormatoFechas.YYYYMMdd),
+                      OperadoresFiltros.MayorOIgual,
+                      New TDateTOString(New TValue(Now), FormatoFechas.YYYYMMdd))
 
             If sQL.Open Then
                 If sQL.RowCount > 0 Then

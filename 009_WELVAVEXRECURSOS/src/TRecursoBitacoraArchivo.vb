@@ -78,9 +78,9 @@ Public Class TRecursoBitacoraArchivo
                 .SetValue("Archivo_Nombre_Almacenado", New TValue(Me._Cols.Nombre_Almacenado))
                 .SetValue("Archivo_Fecha", New TValue(Me._Cols.Fecha))
                 
-                .Where(New TField("Consecutivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Consecutivo_id))
-                .Where(New TField("Detalle_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Detalle_id))
-                .Where(New TField("Archivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Archivo_id))
+                .Where(New TField("Consecutivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Consecutivo_id))
+                .Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Detalle_id))
+                .Where(New TField("Archivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Archivo_id))
                 
                 If .Execute Then
                     Return True
@@ -103,9 +103,9 @@ Public Class TRecursoBitacoraArchivo
             With New TDelete(Me._Transaccion.Conexion)
                 .Table = "Recurso_Bitacora_Detalle_Archivo"
                 
-                .Where(New TField("Consecutivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Consecutivo_id))
-                .Where(New TField("Detalle_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Detalle_id))
-                .Where(New TField("Archivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Archivo_id))
+                .Where(New TField("Consecutivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Consecutivo_id))
+                .Where(New TField("Detalle_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Detalle_id))
+                .Where(New TField("Archivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Archivo_id))
                 
                 If .Execute Then
                     Return True
@@ -138,9 +138,9 @@ Public Class TRecursoBitacoraArchivo
                 .Selected(New TField("A", "Archivo_Fecha"))
                 .From(New TFrom("Recurso_Bitacora_Detalle_Archivo", "A", True))
                 
-                .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Consecutivo_id))
-                .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Detalle_id))
-                .Where(New TField("A", "Archivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Archivo_id))
+                .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Consecutivo_id))
+                .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Detalle_id))
+                .Where(New TField("A", "Archivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Archivo_id))
                 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -187,8 +187,8 @@ Public Class TRecursoBitacoraArchivo
                 
                 ' Param.Bitacora filters Consecutivo_id and Param.Observacion filters Detalle_id,
                 ' so the list holds every attachment of one log line.
-                .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Equals, New TValue(Param.Bitacora))
-                .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Equals, New TValue(Param.Observacion))
+                .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Igual, New TValue(Param.Bitacora))
+                .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Igual, New TValue(Param.Observacion))
                 
                 ' An empty result still returns True. Callers must check Eof to tell there are no
                 ' rows. Col is reset rather than loaded, since the rows go to the table under the
@@ -247,8 +247,8 @@ Public Class TRecursoBitacoraArchivo
         With New TQuery(Me._Transaccion.Conexion)
             .Selected(New TMax(New TField("A", "Archivo_Id"), "Maximo"))
             .From(New TFrom("Recurso_Bitacora_Detalle_Archivo", "A", True))
-            .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Consecutivo_id))
-            .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Equals, New TValue(Me._Cols.Detalle_id))
+            .Where(New TField("A", "Consecutivo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Consecutivo_id))
+            .Where(New TField("A", "Detalle_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Detalle_id))
             
             If .Open Then
                 If IsDBNull(.Data.Rows(0).Item("Maximo")) Then

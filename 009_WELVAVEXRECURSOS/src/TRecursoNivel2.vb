@@ -72,9 +72,9 @@ Public Class TRecursoNivel2
             _miUpdate.SetValue("Nivel2_Fec_Actualizacion", New WELVAVEX.AccesoDatos.TValue(Now))
 
             ' All three key columns are required to match exactly one entry.
-            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
-            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
+            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+            _miUpdate.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
 
             If _miUpdate.Execute Then
                 Return True
@@ -99,9 +99,9 @@ Public Class TRecursoNivel2
 
             _miDelete.Table = "Nivel2"
 
-            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
-            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
+            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+            _miDelete.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
 
             If _miDelete.Execute Then
                 Return True
@@ -133,9 +133,9 @@ Public Class TRecursoNivel2
 
             _MiConsulta.From(New TFrom("Nivel2", "A", True))
 
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
 
             If _MiConsulta.Open() Then
                 If _MiConsulta.RowCount > 0 Then
@@ -184,9 +184,9 @@ Public Class TRecursoNivel2
 
             _MiConsulta.From(New TFrom("Nivel2", "A", True))
 
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_id))
 
             If _MiConsulta.Open() Then
                 ' Unlike ListKey, an empty result still returns True; _Eof is the only sign of no
@@ -228,10 +228,10 @@ Public Class TRecursoNivel2
             _MiConsulta.From(New TFrom("Nivel2", "A", True))
 
             ' No Nivel2_id filter here, so all entries of the pair are returned.
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+            _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
 
-            _MiConsulta.OrdenBy("A", "Nivel2_Nombre", TipoOrden._Ascendente)
+            _MiConsulta.OrdenBy("A", "Nivel2_Nombre", TipoOrden.Ascendente)
 
 
             If _MiConsulta.Open() Then
@@ -289,8 +289,8 @@ Public Class TRecursoNivel2
 
         _MiConsulta.From(New WELVAVEX.AccesoDatos.TFrom("Nivel2", "A", True))
 
-        _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
-        _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
+        _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_id))
+        _MiConsulta.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_id))
 
         If _MiConsulta.Open Then
             ' MAX with no GROUP BY returns one row even when nothing matches, so Rows(0) exists;

@@ -66,10 +66,10 @@ Public Class TRecursoNivel3
             SQL.SetValue("Nivel3_Email", New TValue(_Cols.Email))
             SQL.SetValue("Nivel3_Notificar", New TValue(_Cols.Notificar))
             SQL.SetValue("Nivel3_Fec_Actualizacion", New TValue(Now))
-            SQL.Where(New TField("Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SQL.Where(New TField("Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
-            SQL.Where(New TField("Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
-            SQL.Where(New TField("Nivel3_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel3_id))
+            SQL.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SQL.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            SQL.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
+            SQL.Where(New TField("Nivel3_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel3_id))
             If SQL.Execute Then
                 Return True
             Else
@@ -92,10 +92,10 @@ Public Class TRecursoNivel3
         Try
             SQL = New TDelete(_Transaccion.Conexion)
             SQL.Table = "Nivel3"
-            SQL.Where(New TField("Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SQL.Where(New TField("Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
-            SQL.Where(New TField("Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
-            SQL.Where(New TField("Nivel3_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel3_id))
+            SQL.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SQL.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            SQL.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
+            SQL.Where(New TField("Nivel3_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel3_id))
             If SQL.Execute Then
                 Return True
             Else
@@ -123,10 +123,10 @@ Public Class TRecursoNivel3
             SQL.Selected(New TField("A", "Nivel3_Notificar"))
             SQL.Selected(New TField("A", "Nivel3_Fec_Actualizacion"))
             SQL.From(New TFrom("Nivel3", "A", True))
-            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
-            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
-            SQL.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel3_id))
+            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
+            SQL.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel3_id))
             If SQL.Open Then
                 If SQL.RowCount > 0 Then
                     _Eof = False
@@ -178,13 +178,13 @@ Public Class TRecursoNivel3
             SQL.Selected(New TField("A", "Nivel3_Fec_Actualizacion"))
 
             SQL.From(New TFrom("Nivel3", "A", True))
-            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
+            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
 
-            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
+            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
 
-            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
+            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
 
-            SQL.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel3_id))
+            SQL.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel3_id))
 
             If SQL.Open Then
                 ' Unlike ListKey, no rows still returns True; callers must check _Eof to tell
@@ -217,9 +217,9 @@ Public Class TRecursoNivel3
             ' entry under the given Nivel2_id, sorted by name.
             SQL.Selected(New TConcat("A", "Nivel3_id", "A", "Nivel3_Nombre", "Nivel3", "-"))
             SQL.From(New TFrom("Nivel3", "A", True))
-            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
-            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
+            SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
             SQL.OrdenBy("A", "Nivel3_Nombre", TipoOrden.Ascendente)
             If SQL.Open Then
                 _Eof = SQL.RowCount <= 0
@@ -273,9 +273,9 @@ Public Class TRecursoNivel3
         SQL = New TQuery(_Transaccion.Conexion)
         SQL.Selected(New TMax(New TField("A", "Nivel3_Id"), "Maximo"))
         SQL.From(New TFrom("Nivel3", "A", True))
-        SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Emp_id))
-        SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel1_id))
-        SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.IgualQue, New TValue(_Cols.Nivel2_id))
+        SQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        SQL.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+        SQL.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
         If SQL.Open Then
             ' MAX over no rows returns NULL, so the first entry under a parent gets 1.
             If IsDBNull(SQL.Data.Rows(0).Item("Maximo")) Then

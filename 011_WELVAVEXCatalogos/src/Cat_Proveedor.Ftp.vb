@@ -152,7 +152,7 @@ Public Class TProveedor_Ftp
                 Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 Q.Where(New TField("A", "Ftp_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.CampoNombre Then
-                Q.Where(New TField("A", "Ftp_Nombre"), OperadoresFiltros.Tipo_LIKE, New TConjunto(Param.Nombre))
+                Q.Where(New TField("A", "Ftp_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Q.Open Then

@@ -61,10 +61,10 @@ Public Class TSegEmpresaXRolDash
             ' filter is repeated on the outer query so rows without a matching B row are
             ' excluded. Only A columns are selected, so one A row matched by several B rows would
             ' repeat; Distinct below collapses those repeats.
-            Dim ejoin As New TJoin(TTipoJoin.join_left, "seg_menu_X_rol", "B", True)
-            ejoin.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Iguales, New TField("B", "Rol_Id"))
-            ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
-            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
+            Dim ejoin As New TJoin(TTipoJoin.Left, "seg_menu_X_rol", "B", True)
+            ejoin.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
+            ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
+            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
             ' Distinct compares all three selected columns, so the same role and company with
             ' two different dates still yields two records.
             _Query.Distinct = True
@@ -310,10 +310,10 @@ Public Class TSegHorarioXUsuarioDash
             ' is repeated on the outer query so links without a matching B row are excluded.
             ' Distinct over UsuarioId and HorarioId merges the rows repeated by several
             ' matching B rows.
-            Dim ejoin As New TJoin(TTipoJoin.join_left, "seg_menu_X_usuario", "B", True)
-            ejoin.Where(New TField("A", "usuario_id"), OperadoresFiltros.Iguales, New TField("B", "usuario_id"))
-            ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
-            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
+            Dim ejoin As New TJoin(TTipoJoin.Left, "seg_menu_X_usuario", "B", True)
+            ejoin.Where(New TField("A", "usuario_id"), OperadoresFiltros.Igual, New TField("B", "usuario_id"))
+            ejoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
+            _Query.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
             _Query.Distinct = True
             _Query.Selected(New TField("A", "Usuario_Id", "UsuarioId"))
             _Query.Selected(New TField("A", "Horario_Id", "HorarioId"))
@@ -403,7 +403,7 @@ Public Class TSegMenuDash
             _Query.Selected(New TField("A", "Menu_Orden", "Orden"))
             ' This filter is on the query itself, unlike the join conditions in the other
             ' lists, so rows of any other module are excluded.
-            _Query.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Iguales, New TValue(38))
+            _Query.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
             _Query.From(New TFrom("Seg_Menu", "A", True))
 
             If _Query.Open Then

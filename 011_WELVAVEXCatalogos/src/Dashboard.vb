@@ -51,7 +51,7 @@ Public Class TNivel1Dash
             query.Selected(New TField("A", "Nivel1_Nombre", "Nombre"))
             query.From(New TFrom("Nivel1", "A", True))
             ' Rows with id 0 are removed in SQL before the branch check is applied.
-            query.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Distinto, New TValue(0))
+            query.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
             ' False makes this a positive EXISTS test, so a unit is listed only when at least one
@@ -107,7 +107,7 @@ Public Class TNivel2Dash
             query.Selected(New TField("A", "Nivel2_id", "Nivel2Id"))
             query.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             query.From(New TFrom("Nivel2", "A", True))
-            query.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Distinto, New TValue(0))
+            query.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
             exists.NotExits = False
@@ -214,7 +214,7 @@ Public Class TNivel3Dash
             query.Selected(New TField("A", "Nivel3_id", "Nivel3Id"))
             query.Selected(New TField("A", "Nivel3_Nombre", "Nombre"))
             query.From(New TFrom("Nivel3", "A", True))
-            query.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.Distinto, New TValue(0))
+            query.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
             exists.NotExits = False

@@ -489,7 +489,7 @@ Public Class TAXSBitacoraPrecio
 
             ' The inner join limits the update to detail rows whose branch and item exist in
             ' Articulo_x_Sucursal.
-            Dim InnerAXS As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Sucursal", "AXS", True)
+            Dim InnerAXS As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AXS", True)
             InnerAXS.Where(New TField("ASBPD", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXS", "Suc_Id"))
             InnerAXS.Where(New TField("ASBPD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
 

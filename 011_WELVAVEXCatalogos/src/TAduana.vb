@@ -168,7 +168,7 @@ Public Class TAduana : Inherits TManagerTable
             ' of the company is listed.
             _Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _Q.Where(New TField("A", "Aduana_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                _Q.Where(New TField("A", "Aduana_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Q.Where(New TField("A", "Aduana_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -208,7 +208,7 @@ Public Class TAduana : Inherits TManagerTable
             _Q.From(New TFrom("Aduana", "A", True))
             _Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _Q.Where(New TField("A", "Aduana_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                _Q.Where(New TField("A", "Aduana_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Q.Where(New TField("A", "Aduana_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

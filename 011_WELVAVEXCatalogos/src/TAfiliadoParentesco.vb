@@ -152,7 +152,7 @@ Public Class TAfiliadoParentesco
             ' Name matches any part of the name and Id matches exactly. Any other filter type
             ' applies no condition, so every row is returned.
             If Param.TipoFiltro = TParam.Name Then
-                _Tabla.Where(New TField("A", "Parentesco_Nombre"), OperadoresFiltros.Contiene,
+                _Tabla.Where(New TField("A", "Parentesco_Nombre"), OperadoresFiltros.Parecido,
                              New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Tabla.Where(New TField("A", "Parentesco_Id"), OperadoresFiltros.Igual,
@@ -195,7 +195,7 @@ Public Class TAfiliadoParentesco
             _Tabla.Selected(New TField("A", "Parentesco_Titular", "Titular"))
             _Tabla.From(New TFrom("Afiliado_Parentesco", "A", True))
             If Param.TipoFiltro = TParam.Name Then
-                _Tabla.Where(New TField("A", "Parentesco_Nombre"), OperadoresFiltros.Contiene,
+                _Tabla.Where(New TField("A", "Parentesco_Nombre"), OperadoresFiltros.Parecido,
                              New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Tabla.Where(New TField("A", "Parentesco_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))

@@ -245,7 +245,7 @@ Public Class TAlmacenFiscal
             _Q.From(New TFrom("Almacen_Fiscal", "A", True))
             _Q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _Q.Where(New TField("A", "Almacen_Fiscal_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                _Q.Where(New TField("A", "Almacen_Fiscal_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Q.Where(New TField("A", "Almacen_Fiscal_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -286,7 +286,7 @@ Public Class TAlmacenFiscal
 
             _Q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _Q.Where(New TField("A", "Almacen_Fiscal_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                _Q.Where(New TField("A", "Almacen_Fiscal_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 _Q.Where(New TField("A", "Almacen_Fiscal_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

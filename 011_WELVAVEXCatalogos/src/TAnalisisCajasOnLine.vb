@@ -37,7 +37,7 @@ Public Class TAnalisisCajasOnLine
                 Case TTipoAnalisisCajas.CajasOfflineZCortePendiente
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("OPEN"))
-                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorIgual, New TValue(ObtenerTiempoDesconexionCajas()))
+                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorOIgual, New TValue(ObtenerTiempoDesconexionCajas()))
                 Case TTipoAnalisisCajas.CajasOfflineZCorteListo
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("CLOSE"))
@@ -61,8 +61,8 @@ Public Class TAnalisisCajasOnLine
     Public Function ObtenerAnalisisCajasOnLine(pEmpresaId As Integer, pTipoAnalisis As TTipoAnalisisCajas, pUsuario_Id As Integer) As List(Of TRegAnalisisCajasOnLine)
         Dim respuestas As New List(Of TRegAnalisisCajasOnLine)
         Try
-            Dim lo_JoinSuc As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
-            Dim lo_JoinB As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B", True)
+            Dim lo_JoinSuc As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim lo_JoinB As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
             ' The branch is matched on both company and branch id. Cadena and Tipo_Sucursal hang
             ' off B, so their columns come back null when the branch is missing.
             lo_JoinB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -72,16 +72,16 @@ Public Class TAnalisisCajasOnLine
             ' The user filter sits in the ON clause of an inner join, so only registers of
             ' branches the user may access are returned.
             lo_JoinSuc.Where(New TField("X", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
-            Dim lo_JoinC As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
+            Dim lo_JoinC As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
             lo_JoinC.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             lo_JoinC.Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
             ' An inner join, so registers whose Usuario_id matches no Seg_Usuario row are dropped
             ' from the list. The IsNull below only covers a null name on a matched user.
-            Dim lo_JoinD As New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario", "D", True)
+            Dim lo_JoinD As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "D", True)
             lo_JoinD.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_id"))
 
-            Dim lo_JoinTS As New TJoin(TTipoJoin.LeftJoin, "Tipo_Sucursal", "E", True)
+            Dim lo_JoinTS As New TJoin(TTipoJoin.Left, "Tipo_Sucursal", "E", True)
             lo_JoinTS.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             lo_JoinTS.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("B", "TipoSucursal_id"))
             Dim lo_Query As New TQuery(_Transaccion.Conexion)
@@ -130,7 +130,7 @@ Public Class TAnalisisCajasOnLine
                 Case TTipoAnalisisCajas.CajasOfflineZCortePendiente
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("OPEN"))
-                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorIgual, New TValue(liTiempoDesconexion))
+                    lo_Query.Where(New TField(" ", "DateDiff(mi, A.Bit_Fecha, A.Analisis_Fecha_Ejecucion)"), OperadoresFiltros.MayorOIgual, New TValue(liTiempoDesconexion))
                 Case TTipoAnalisisCajas.CajasOfflineZCorteListo
                     lo_Query.Where(New TField("A", "Caja_Activa"), OperadoresFiltros.Igual, New TValue(1))
                     lo_Query.Where(New TField("A", "Cierre_Estado"), OperadoresFiltros.Igual, New TValue("CLOSE"))

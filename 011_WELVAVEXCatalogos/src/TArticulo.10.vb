@@ -11,23 +11,23 @@ Partial Public Class TArticulo
     Public Function Lista_Con_Especificacion_Uno_Proveedor_Agencia(pEmp_Id As Int32, pSuc_Id As Int32, ByVal pValor_Busqueda As String, pProv_Id As Int32, pAgen_Id As Int32, pBodega As Int32) As Boolean
         Try
             Dim _Qry As New TQuery(_Transaccion.Conexion)
-            Dim J0 As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Sucursal", "F", True)
+            Dim J0 As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "F", True)
             J0.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J0.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             J0.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
             J0.Where(New TField("F", "AxS_Activo"), OperadoresFiltros.Igual, New TValue(True))
 
-            Dim JEq As New TJoin(TTipoJoin.LeftJoin, "Articulo_Equivalente", "H", True)
+            Dim JEq As New TJoin(TTipoJoin.Left, "Articulo_Equivalente", "H", True)
             JEq.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             JEq.Where(New TField("H", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
-            Dim J3 As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Proveedor_Agencia", "G", True)
+            Dim J3 As New TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor_Agencia", "G", True)
             J3.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             J3.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("G", "Articulo_Id"))
             J3.Where(New TField("G", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
             J3.Where(New TField("G", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgen_Id))
 
-            Dim J4 As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Bodega", "I", True)
+            Dim J4 As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "I", True)
             J4.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             J4.Where(New TField("I", "Suc_Id"), OperadoresFiltros.Igual, New TField(pSuc_Id))
             J4.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.Igual, New TField("G", "Articulo_Id"))
@@ -36,20 +36,20 @@ Partial Public Class TArticulo
 
             ' This join is not tied to the article. Only group 1 and specification 1 qualify, and
             ' C then attaches the value for each article in E.
-            Dim J1 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especif_x_Grupo", "A", True)
+            Dim J1 As New TJoin(TTipoJoin.Left, "Articulo_Especif_x_Grupo", "A", True)
             J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J1.Where(New TField("A", "GrupoEsp_Id"), OperadoresFiltros.Igual, New TValue(1))
             J1.Where(New TField("A", "Espec_Id"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim J2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especif_Definicion", "B", True)
+            Dim J2 As New TJoin(TTipoJoin.Left, "Articulo_Especif_Definicion", "B", True)
             J2.Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TField("A", "Espec_Id"))
 
-            Dim J5 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especificacion", "C", True)
+            Dim J5 As New TJoin(TTipoJoin.Left, "Articulo_Especificacion", "C", True)
             J5.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             J5.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
             J5.Where(New TField("C", "Espec_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Id"))
 
-            Dim J6 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "D", True)
+            Dim J6 As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "D", True)
             J6.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             J6.Where(New TField("D", "Espec_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Id"))
             J6.Where(New TField("D", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Custom_Id"))
@@ -77,9 +77,9 @@ Partial Public Class TArticulo
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 .Where(New TField("E", "Articulo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(1))
                 ' Code, name and equivalent code are all matched against the same search pattern.
-                .WhereOR(New TField("E", "Articulo_Id"), OperadoresFiltros.Como, New TConjunto(pValor_Busqueda))
-                .WhereOR(New TField("E", "Articulo_Nombre"), OperadoresFiltros.Como, New TConjunto(pValor_Busqueda))
-                .WhereOR(New TField("H", "Equivalente_Id"), OperadoresFiltros.Como, New TConjunto(pValor_Busqueda))
+                .WhereOR(New TField("E", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(pValor_Busqueda))
+                .WhereOR(New TField("E", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor_Busqueda))
+                .WhereOR(New TField("H", "Equivalente_Id"), OperadoresFiltros.Parecido, New TConjunto(pValor_Busqueda))
                 ' Grouping on every selected column collapses the duplicate rows that the left
                 ' join to Articulo_Equivalente produces. An article with three equivalent codes
                 ' would otherwise come back as three identical rows.
@@ -111,26 +111,26 @@ Partial Public Class TArticulo
     Public Function Articulo_Con_Especificacion_Uno(pEmp_Id As Int32, pSuc_Id As Int32, ByVal pValor_Busqueda As String) As Boolean
         Try
             Dim _Qry As New TQuery(_Transaccion.Conexion)
-            Dim J0 As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Sucursal", "F", True)
+            Dim J0 As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "F", True)
             J0.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J0.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             J0.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
             J0.Where(New TField("F", "AxS_Activo"), OperadoresFiltros.Igual, New TValue(True))
 
-            Dim J1 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especif_x_Grupo", "A", True)
+            Dim J1 As New TJoin(TTipoJoin.Left, "Articulo_Especif_x_Grupo", "A", True)
             J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J1.Where(New TField("A", "GrupoEsp_Id"), OperadoresFiltros.Igual, New TValue(1))
             J1.Where(New TField("A", "Espec_Id"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim J2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especif_Definicion", "B", True)
+            Dim J2 As New TJoin(TTipoJoin.Left, "Articulo_Especif_Definicion", "B", True)
             J2.Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TField("A", "Espec_Id"))
 
-            Dim J5 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Especificacion", "C", True)
+            Dim J5 As New TJoin(TTipoJoin.Left, "Articulo_Especificacion", "C", True)
             J5.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             J5.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
             J5.Where(New TField("C", "Espec_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Id"))
 
-            Dim J6 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "D", True)
+            Dim J6 As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "D", True)
             J6.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             J6.Where(New TField("D", "Espec_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Id"))
             J6.Where(New TField("D", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Custom_Id"))
@@ -179,7 +179,7 @@ Partial Public Class TArticulo
                 ' The name pattern applies only when the filter type is Nombre. The company and
                 ' category conditions always apply.
                 If (pParam.TipoFiltro = TParam.Nombre) Then
-                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Como, New TConjunto(pParam.Nombre))
+                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pParam.Nombre))
                 End If
 
                 .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(pParam.Categoria))

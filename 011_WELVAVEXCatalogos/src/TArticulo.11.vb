@@ -75,11 +75,11 @@ Partial Public Class TArticulo
             Dim spExec As TStoreProcedure
             spExec = New TStoreProcedure(_Transaccion.Conexion)
             spExec.SpName = "CU_Asociar_Articulos_Variables"
-            spExec.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            spExec.Param(New TValue(pArticuloBaseId), TTipoParamSP.Entrada)
-            spExec.Param(New TValue(pArticuloVariableId), TTipoParamSP.Entrada)
-            spExec.Param(New TValue(pCaracteristica), TTipoParamSP.Entrada)
-            spExec.Param(New TValue(pFrecuentes), TTipoParamSP.Entrada)
+            spExec.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            spExec.Param(New TValue(pArticuloBaseId), TTipoParamSP.Input)
+            spExec.Param(New TValue(pArticuloVariableId), TTipoParamSP.Input)
+            spExec.Param(New TValue(pCaracteristica), TTipoParamSP.Input)
+            spExec.Param(New TValue(pFrecuentes), TTipoParamSP.Input)
             If spExec.Execute Then Else Throw New Exception(spExec.MSG_Error)
             Return True
         Catch ex As Exception

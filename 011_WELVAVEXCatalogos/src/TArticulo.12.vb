@@ -25,25 +25,25 @@ Partial Public Class TArticulo
                 regParam = ParamG.Param
             End If
 
-            Dim JoinCat2 As New TJoin(TTipoJoin.Join, "SubCategoria_Articulo", "B1", True)
+            Dim JoinCat2 As New TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "B1", True)
             With JoinCat2
                 .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
             End With
-            Dim JoinCat3 As New TJoin(TTipoJoin.Join, "SubCategoria2_Articulo", "C1", True)
+            Dim JoinCat3 As New TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "C1", True)
             With JoinCat3
                 .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
                 .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End With
-            Dim JoinCat4 As New TJoin(TTipoJoin.Join, "SubCategoria3_Articulo", "D1", True)
+            Dim JoinCat4 As New TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "D1", True)
             With JoinCat4
                 .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
                 .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
                 .Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
                 .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
             End With
-            Dim JoinCat5 As New TJoin(TTipoJoin.Join, "SubCategoria4_Articulo", "E1", True)
+            Dim JoinCat5 As New TJoin(TTipoJoin.Inner, "SubCategoria4_Articulo", "E1", True)
             With JoinCat5
                 .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
                 .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
@@ -51,7 +51,7 @@ Partial Public Class TArticulo
                 .Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
                 .Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
             End With
-            Dim JoinArt As New TJoin(TTipoJoin.Join, "Articulo", "A", True)
+            Dim JoinArt As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
 
             With JoinArt
                 ' Articulo joins to the deepest category level in use and must match every key of
@@ -82,7 +82,7 @@ Partial Public Class TArticulo
                 End Select
             End With
 
-            Dim JoinProveedores As New TJoin(TTipoJoin.Join, "Articulo_x_Proveedor", "B", True)
+            Dim JoinProveedores As New TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor", "B", True)
             JoinProveedores.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim Obj As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
@@ -99,19 +99,19 @@ Partial Public Class TArticulo
             Obj.From(JoinArt)
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
 
-            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Casas))
+            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
             If pParam.Categorias <> "Todas" Then
                 ' Categorias holds Consecutivo values of the deepest level table, not Categoria_Id
                 ' values.
                 Select Case regParam.SubNivelesCategoria
                     Case 5
-                        Obj.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.Dentro, New TConjunto(pParam.Categorias))
+                        Obj.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
                     Case 4
-                        Obj.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.Dentro, New TConjunto(pParam.Categorias))
+                        Obj.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
                     Case 3
-                        Obj.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.Dentro, New TConjunto(pParam.Categorias))
+                        Obj.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
                     Case 2
-                        Obj.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.Dentro, New TConjunto(pParam.Categorias))
+                        Obj.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
                 End Select
             End If
 
@@ -122,11 +122,11 @@ Partial Public Class TArticulo
                 If (Equivalente <> pParam.Articulo) Then
                     Obj.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Equivalente))
                 Else
-                    Obj.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Como, New TConjunto(pParam.Articulo))
+                    Obj.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(pParam.Articulo))
                 End If
             ElseIf pParam.TipoFiltro = TParam.Nombre Then
                 ' Name and code are concatenated so one search text can hit either of them.
-                Obj.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Como, New TConjunto(pParam.Nombre))
+                Obj.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(pParam.Nombre))
             End If
 
             Obj.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
@@ -136,12 +136,12 @@ Partial Public Class TArticulo
                 ' supplier.
                 Obj.Distinct = True 'Excluir Componentes Repetidos
                 Obj.From(JoinProveedores)
-                Obj.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Proveedores))
+                Obj.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pParam.Proveedores))
             End If
 
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
 
-            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Casas))
+            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
 
             ' Items flagged 1 as external services are never listed.
             Obj.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(1))
@@ -170,7 +170,7 @@ Partial Public Class TArticulo
         Try
             Dim Lista As New List(Of TRegArticulo)
 
-            Dim JoinProveedores As New TJoin(TTipoJoin.Join, "Articulo_x_Proveedor", "B", True)
+            Dim JoinProveedores As New TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor", "B", True)
             JoinProveedores.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim Obj As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
@@ -186,32 +186,32 @@ Partial Public Class TArticulo
                 ' This is an inner join, so while Filtro is set only items with at least one
                 ' Articulo_Equivalente row are returned. An item with several equivalents yields
                 ' several rows, hence Distinct.
-                Dim JoinEquivalencia As New TJoin(TTipoJoin.Join, "Articulo_Equivalente", "E", True)
+                Dim JoinEquivalencia As New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "E", True)
                 JoinEquivalencia.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
                 JoinEquivalencia.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 Obj.From(JoinEquivalencia)
 
                 ' Concatenating the name and the equivalent code lets one search text match either
                 ' of them.
-                Obj.Where(New TField("", "A.Articulo_Nombre + E.Equivalente_Id"), OperadoresFiltros.Como, New TConjunto(pParam.Filtro))
+                Obj.Where(New TField("", "A.Articulo_Nombre + E.Equivalente_Id"), OperadoresFiltros.Parecido, New TConjunto(pParam.Filtro))
             End If
 
             If pParam.Proveedores <> "Todos" Then
                 Obj.Distinct = True 'Excluir Componentes Repetidos
                 Obj.From(JoinProveedores)
-                Obj.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Proveedores))
+                Obj.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pParam.Proveedores))
             End If
 
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
 
-            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Casas))
+            If (pParam.Casas <> "Todas") Then Obj.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
 
             If (pParam.Categorias <> "Todas") Then
                 ' Category and subcategory lists are filtered independently, so they act as a
                 ' cross product. For example, Categorias {1,2} with Subcategorias {10} matches
                 ' both (1,10) and (2,10).
-                Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Categorias))
-                Obj.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.Dentro, New TConjunto(pParam.Subcategorias))
+                Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
+                Obj.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Subcategorias))
             End If
 
             Obj.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(1))

@@ -57,7 +57,7 @@ Partial Public Class TArticulo
             qryDatos.Selected(New TField("B", "Articulo_Nombre"))
             ' Price is always the constant 0, cast to an integer, so the result still has an
             ' Articulo_Price column.
-            qryDatos.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0), TypeField.Entero, "Articulo_Precio"))
+            qryDatos.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0), TypeField.Int, "Articulo_Precio"))
 
 
             qryDatos.Selected(New TField("B", "Marca_Id"))
@@ -143,7 +143,7 @@ Partial Public Class TArticulo
             ' pArticulos_Ids is passed as a whole to TConjunto for the IN filter. The result
             ' holds only ids that are external services of this company, so any id missing
             ' from it is not one.
-            qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In_, New TConjunto(pArticulos_Ids))
+            qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos_Ids))
             qry.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(1))
             qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
 

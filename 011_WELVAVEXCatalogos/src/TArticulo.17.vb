@@ -12,8 +12,8 @@ Partial Public Class TArticulo
         
         SQl.Selected(New TField(" Max(RIGHT(A.Articulo_Id,LEN(A.Articulo_Id)-CHARINDEX('-',A.Articulo_Id)))"))
         SQl.From(New TFrom("Articulo", "A", True))
-        SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
+        SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
         SQl.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
         If SQl.Open Then
@@ -40,9 +40,9 @@ Partial Public Class TArticulo
             Dim query As New TQuery(_Transaccion.Conexion)
             query.Selected(New TField("A", "Articulo_Id"))
             query.From(New TFrom("Articulo", "A", True))
-            query.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
+            query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
-            query.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
+            query.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If query.Open = True Then
 
@@ -78,8 +78,8 @@ Partial Public Class TArticulo
 
         SQl.Selected(New TField("A", "Articulo_Variable_Consecutivo"))
         SQl.From(New TFrom("Articulo", "A", True))
-        SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
+        SQl.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        SQl.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
         If SQl.Open AndAlso SQl.RowCount > 0 Then
             If IsDBNull(SQl.Data.Rows(0)("Articulo_Variable_Consecutivo")) Then
@@ -111,7 +111,7 @@ Partial Public Class TArticulo
             SQL.Into("Impuesto_Fec_Actualizacion", New TValue(Now))
 
             SQL.From(New TFrom("Impuesto", True))
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
             If SQL.Execute() Then
                 Return True
@@ -143,8 +143,8 @@ Partial Public Class TArticulo
             SQL.Into("Impuesto_Fec_Actualizacion", New TValue(Now))
 
             SQL.From(New TFrom("Impuesto", True))
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Impuesto_Id"), OperadoresFiltros.Distinto_que, New TConjunto(_Cols.Lista_Impuestos))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Impuesto_Id"), OperadoresFiltros.Diferente, New TConjunto(_Cols.Lista_Impuestos))
 
             If SQL.Execute() Then
                 Return True
@@ -171,8 +171,8 @@ Partial Public Class TArticulo
 
             Query.Selected(New TField("Agencia_Id"))
             Query.From(New TFrom("Proveedor_Agencia", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
 
             If Query.Open Then
 
@@ -225,9 +225,9 @@ Partial Public Class TArticulo
 
             Query.Selected(New TField("Prov_Id"))
             Query.From(New TFrom("Articulo_x_Proveedor", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(pProv_Id))
-            Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If Query.Open Then
 
@@ -252,10 +252,10 @@ Partial Public Class TArticulo
 
             Query.Selected(New TField("Prov_Id"))
             Query.From(New TFrom("Articulo_x_Proveedor_Agencia", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(pProv_Id))
-            Query.Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(pAgencia_Id))
-            Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            Query.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgencia_Id))
+            Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If Query.Open Then
 
@@ -321,11 +321,11 @@ Partial Public Class TArticulo
             Query.Selected(New TField("P", "Prov_Id"))
             Query.From(New TFrom("Sucursal", "S", True))
             Query.From(New TFrom("Proveedor_Cedi_x_Cadena", "P", True))
-            Query.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' These two conditions join the tables. Without them every supplier in the table would
             ' be returned.
-            Query.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Equal, New TField("S", "Emp_Id"))
-            Query.Where(New TField("P", "Cadena_Id"), OperadoresFiltros.Equal, New TField("S", "Cadena_Id"))
+            Query.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            Query.Where(New TField("P", "Cadena_Id"), OperadoresFiltros.Igual, New TField("S", "Cadena_Id"))
             Query.OrdenBy("P", "Prov_Id", TipoOrden.Ascendente)
             If Query.Open Then
                 If Query.RowCount > 0 Then
@@ -367,8 +367,8 @@ Partial Public Class TArticulo
                                 _SQL.Into("AxPA_Disponible", New TValue(True))
                                 _SQL.Into("AxPA_Factor_Empaque", New TValue(1))
                                 _SQL.From(New TFrom("Proveedor_Agencia", "A", True))
-                                _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                                _SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Equal, New TValue(Reg("Prov_Id")))
+                                _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                _SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Reg("Prov_Id")))
                                 If _SQL.Execute() Then
                                     ' Clears the From and Where clauses so the next supplier's
                                     ' insert is a plain values insert again.

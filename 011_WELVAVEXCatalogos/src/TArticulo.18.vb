@@ -16,11 +16,11 @@ Partial Public Class TArticulo
             query_sucursales.Selected(New TField("B", "Bodega_Id"))
             query_sucursales.From(New TFrom("Sucursal", "S", True))
             query_sucursales.From(New TFrom("Bodega", "B", True))
-            query_sucursales.Where(New TField("S", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+            query_sucursales.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' These join conditions make one queue row per warehouse. A branch with no warehouse
             ' gets nothing, and a branch with several warehouses gets one row for each.
-            query_sucursales.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("S", "Emp_Id"))
-            query_sucursales.Where(New TField("B", "Suc_Id"), OperadoresFiltros.opIgual, New TField("S", "Suc_Id"))
+            query_sucursales.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            query_sucursales.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             query_sucursales.OrdenBy("S", "Suc_Id", TipoOrden.Ascendente)
 
 

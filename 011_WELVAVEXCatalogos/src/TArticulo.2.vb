@@ -78,13 +78,13 @@ Partial Public Class TArticulo
             Update.SetValue("Articulo_Codigo_Hijo", New TValue("''"))
             Update.SetValue("Articulo_Codigo_Padre", New TValue("''"))
             Update.Where(New TField("Emp_Id"), , New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("Articulo_Id"), OperadoresFiltros.IN, New TConjunto(Codigos))
+            Update.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(Codigos))
             Dim Update_Info As New TUpdate(_Transaccion.Conexion)
             Update_Info.Table = "Articulo_Info"
             Update_Info.SetValue("Articulo_Codigo_Hijo", New TValue("''"))
             Update_Info.SetValue("Articulo_Codigo_Padre", New TValue("''"))
             Update_Info.Where(New TField("Emp_Id"), , New TValue(_Cols.Emp_Id))
-            Update_Info.Where(New TField("Articulo_Id"), OperadoresFiltros.IN, New TConjunto(Codigos))
+            Update_Info.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(Codigos))
 
             If Update.Execute() Then
                 If Not Update_Info.Execute() Then
@@ -271,8 +271,8 @@ Partial Public Class TArticulo
 
             Query.Where(New TField("B", "Bodega_Id"), , New TValue(Param.Param.Bodega_Facturacion))
 
-            Query.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(_Cols.Nombre))
-            Query.WhereOR(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(_Cols.Nombre))
+            Query.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Nombre))
+            Query.WhereOR(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Nombre))
 
             Query.OrdenBy(New TField("A", "Articulo_Nombre"))
 

@@ -59,9 +59,9 @@ Partial Public Class TArticulo
 
             ' Parameters are added without names, so the order Emp_Id, Codigo_Padre, Articulo_Id
             ' must match the procedure's parameter list.
-            _Sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Codigo_Padre), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Articulo_Id), TTipoParamSP.Entrada)
+            _Sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Codigo_Padre), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Articulo_Id), TTipoParamSP.Input)
 
             If Not _Sp.Execute Then
                 _MsgError = _Sp.MSG_Error

@@ -177,8 +177,8 @@ Partial Public Class TArticulo
 
             ' The child row's Articulo_Id is its child code. Emp_Id keeps a row with the same code
             ' under another company from being touched.
-            sSql.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            sSql.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Codigo_Hijo))
+            sSql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sSql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Codigo_Hijo))
 
             ' Articulo_Info mirrors only part of Articulo: classification, codes, name, custom
             ' fields, dimensions, weight, temperature and some flags. It holds no prices, margins
@@ -249,8 +249,8 @@ Partial Public Class TArticulo
             sSqlInfo.SetValue("Unidad_Tipo_Default", New TValue(_Cols.Unidad_Tipo_Default))
 
             ' Same key as the Articulo update, so both statements always target the same product.
-            sSqlInfo.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            sSqlInfo.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Codigo_Hijo))
+            sSqlInfo.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sSqlInfo.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Codigo_Hijo))
 
             ' Articulo is written first and Articulo_Info only if that succeeds. When the summary
             ' update fails, nothing here undoes the Articulo update already run. Keeping both

@@ -42,10 +42,10 @@ Partial Public Class TArticulo
                     .SetValue("Articulo_Produccion_Post_Venta ", New TValue(_Cols.Ajuste_Produccion_Post_Venta))
                     .SetValue("Articulo_Proveedor_Precio_Manual", New TValue(_Cols.Proveedor_Precio_Manual))
                     .SetValue("Articulo_Fundacion", New TValue(_Cols.Fundacion))
-                    .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                     ' The child is matched by Codigo_Hijo inside the parent's Emp_Id. A child code
                     ' under another Emp_Id is not touched.
-                    .Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Codigo_Hijo))
+                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Codigo_Hijo))
                 End With
 
 
@@ -66,8 +66,8 @@ Partial Public Class TArticulo
                     .SetValue("Tipo_Articulo_Id", New TValue(_Cols.TipoArticulo_Id))
                     .SetValue("Grupo_Esp_Id", New TValue(_Cols.GrupoEspId))
                     .SetValue("Articulo_Visibilidad", New TValue(_Cols.Visibilidad))
-                    .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                    .Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Codigo_Hijo))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Codigo_Hijo))
                 End With
 
                 ' The Articulo update runs first. If the Articulo_Info update then fails, the
@@ -237,14 +237,14 @@ Partial Public Class TArticulo
             End Select
 
 
-            DCmd.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            DCmd.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Articulo_Id))
+            DCmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            DCmd.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
-            cmdUpdateInfo.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            cmdUpdateInfo.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' Articulo_Info rows are matched on Articulo_Variable_Conjunto, not Articulo_Id, so
             ' every detail row linked to this article is updated, and none when it has no linked
             ' rows.
-            cmdUpdateInfo.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros._Igual, New TValue(_Cols.Articulo_Id))
+            cmdUpdateInfo.Where(New TField("Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If DCmd.Execute() Then
                 ' The Articulo_Info command always gets its filters, but it runs only when a Case
                 ' set FlagUpdateInfo. Options 1 to 13, 21 and 23 change the Articulo row alone.

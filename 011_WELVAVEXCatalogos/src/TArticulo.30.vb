@@ -16,8 +16,8 @@ Partial Public Class TArticulo
             sql.Selected(New TField("A", "Articulo_Id"))
             sql.Selected(New TField("A", "Articulo_Nombre"))
             sql.From(New TFrom("Articulo", "A", True))
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden._asc)
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If sql.Open Then
                 Return (From DR As DataRow In sql.Data.Rows
                         Select New TRegArticulo With {.Emp_Id = Param.Empresa,
@@ -40,8 +40,8 @@ Partial Public Class TArticulo
             Dim Sel As New TQuery(_Transaccion.Conexion)
             Sel.Selected(New TField("A", "Articulo_Id"))
             Sel.From(New TFrom("Articulo", "A", True))
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pEmpresa))
-            Sel.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._igual, New TValue(pNombre))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+            Sel.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Igual, New TValue(pNombre))
             If Sel.Open Then
                 _Eof = Sel.RowCount <= 0
                 Return Not _Eof

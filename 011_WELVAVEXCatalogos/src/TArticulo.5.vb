@@ -222,13 +222,13 @@ Partial Public Class TArticulo
                     If Str_Articulo_Id <> Param.Articulo Then
                         Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Str_Articulo_Id))
                     Else
-                        Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.[Like], New TConjunto(Param.Articulo))
+                        Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                     End If
 
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
                     ' Like runs against the name joined to the id, so the term can match text in
                     ' either one. The supplier branch below matches the name only.
-                    Qy.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    Qy.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 Qy.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
@@ -266,11 +266,11 @@ Partial Public Class TArticulo
                     If Str_Articulo_Id <> Param.Articulo Then
                         Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Str_Articulo_Id))
                     Else
-                        Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.[Like], New TConjunto(Param.Articulo))
+                        Qy.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                     End If
 
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    Qy.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    Qy.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 Qy.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))

@@ -57,22 +57,22 @@ Partial Public Class TArticulo
     Public Function ListaPrecio(ByVal Param As ParamFilter) As Boolean
         Try
             ' These are left joins, so items without tax or without a main image are still listed.
-            Dim join As New TJoin(TTipoJoin._left, "Impuesto_Articulo", "C", True)
-            join.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("C", "Emp_Id"))
-            join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TField("C", "Articulo_Id"))
+            Dim join As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "C", True)
+            join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            Dim join2 As New TJoin(TTipoJoin._left, "Impuesto_Sucursal", "D", True)
-            join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros._igual, New TField("D", "Emp_Id"))
-            join2.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros._igual, New TField("D", "Impuesto_Id"))
+            Dim join2 As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "D", True)
+            join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            join2.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("D", "Impuesto_Id"))
             ' The tax rate is taken from the same branch as the price row in B.
-            join2.Where(New TField("D", "Suc_id"), OperadoresFiltros._igual, New TField("B", "Suc_id"))
+            join2.Where(New TField("D", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
 
-            Dim join3 As New TJoin(TTipoJoin._left, "Articulo_Imagenes", "E", True)
-            join3.Where(New TField("E", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            join3.Where(New TField("E", "Articulo_id"), OperadoresFiltros._igual, New TField("B", "Articulo_id"))
+            Dim join3 As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "E", True)
+            join3.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            join3.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
             ' Only images flagged as main are joined. An item with several main images would
             ' appear once per such row.
-            join3.Where(New TField("E", "Imagen_Principal"), OperadoresFiltros._igual, New TValue(1))
+            join3.Where(New TField("E", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
             Dim sql As New TQuery(_Transaccion.Conexion)
             ' An empty Articulo_Codigo_Padre is reported as NO in [Es suelto] by the added WHEN.
@@ -100,27 +100,27 @@ Partial Public Class TArticulo
 
             ' A and B have no explicit join, so these two conditions keep each item paired with
             ' its own branch row.
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TField("B", "Articulo_id"))
-            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TValue(Param.Sucursal))
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' A Categoria of zero or less means no category filter.
-            If Param.Categoria > 0 Then sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._igual, New TValue(Param.Categoria))
+            If Param.Categoria > 0 Then sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
 
             If Param.TipoFiltro = TParam.Id Then
                 res = Determina_Equivalente(Param.Empresa, Param.Articulo)
                 ' When the item id resolves to a different equivalent id, that id is matched
                 ' exactly. Otherwise the typed value is matched with _como.
                 If res <> Param.Articulo Then
-                    sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros._igual, New TValue(res))
+                    sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(res))
                 Else
-                    sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros._como, New TConjunto(Param.Articulo))
+                    sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 End If
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._como, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden._asc)
+            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If sql.Open Then
                 ' An empty result still returns True. Callers must check _Eof, not the return
                 ' value, to tell there were no rows.
@@ -154,18 +154,18 @@ Partial Public Class TArticulo
             sql.Selected(New TField("A", "Articulo_Nombre", "Nombre"))
 
             sql.From(New TFrom("Articulo_Info", "A", True))
-            sql.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            sql.Where(New TField("Articulo_Compuesto"), OperadoresFiltros._igual, New TValue(True))
+            sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            sql.Where(New TField("Articulo_Compuesto"), OperadoresFiltros.Igual, New TValue(True))
 
             If Param.TipoFiltro = TParam.Id Then
                 ' Param.Articulo is replaced by its equivalent id before the exact match.
                 Param.Articulo = Determina_Equivalente(Param.Empresa, Param.Articulo)
-                sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros._igual, New TValue(Param.Articulo))
+                sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._como, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden._asc)
+            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If sql.Open Then
                 _Eof = sql.RowCount <= 0
                 Clear()
@@ -200,10 +200,10 @@ Partial Public Class TArticulo
             ' The returned name is labelled as id-name for display.
             sql.Selected(New TField("A", "Articulo_Id + '-' + Articulo_Nombre", "Articulo_Nombre"))
             sql.From(New TFrom("Articulo", "A", True))
-            sql.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
+            sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' The id and name are matched as one concatenated string, so the text can hit either
             ' part.
-            sql.Where(New TField("Articulo_id + Articulo_Nombre"), OperadoresFiltros._como, New TConjunto(_Cols.Nombre))
+            sql.Where(New TField("Articulo_id + Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Nombre))
 
             If sql.Open Then
                 ' No rows returns False with an empty _MsgError. A query failure also returns
@@ -246,13 +246,13 @@ Partial Public Class TArticulo
             sql.From(New TFrom("Articulo_x_Proveedor", "B", True))
 
 
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._como, New TConjunto(_Cols.Nombre))
-            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            sql.Where(New TField("B", "Articulo_id"), OperadoresFiltros._igual, New TField("A", "Articulo_id"))
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Nombre))
+            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            sql.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
             ' The supplier filter is always applied, whether or not Param.Proveedores is empty.
-            sql.Where(New TField("B", "Prov_Id"), OperadoresFiltros._in, New TConjunto(Param.Proveedores))
+            sql.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
 
             If sql.Open Then
                 If sql.RowCount > 0 Then
@@ -289,25 +289,25 @@ Partial Public Class TArticulo
             sql.Selected(New TField("A", "Articulo_Nombre", "Nombre"))
 
             sql.From(New TFrom("Articulo", "A", True))
-            sql.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
+            sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Id Then
                 ' Unlike the other lists, the id is matched exactly as given, with no equivalent
                 ' lookup.
-                sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros._igual, New TValue(Param.Articulo))
+                sql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._como, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Each empty list string means no filter on that column. Non-empty values are applied
             ' together, so an item must match all of them.
-            If Param.Casas <> "" Then sql.Where(New TField("A", "Casa_Id"), OperadoresFiltros._in, New TConjunto(Param.Casas))
-            If Param.Categorias <> "" Then sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._in, New TConjunto(Param.Categorias))
-            If Param.Subcategorias <> "" Then sql.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._in, New TConjunto(Param.Subcategorias))
-            If Param.TipoArticulos <> "" Then sql.Where(New TField("A", "Tipo_Articulo_Id"), OperadoresFiltros._in, New TConjunto(Param.TipoArticulos))
+            If Param.Casas <> "" Then sql.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
+            If Param.Categorias <> "" Then sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
+            If Param.Subcategorias <> "" Then sql.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.En, New TConjunto(Param.Subcategorias))
+            If Param.TipoArticulos <> "" Then sql.Where(New TField("A", "Tipo_Articulo_Id"), OperadoresFiltros.En, New TConjunto(Param.TipoArticulos))
 
 
-            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden._asc)
+            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If sql.Open Then
                 _Eof = sql.RowCount <= 0
                 Clear()

@@ -41,8 +41,8 @@ Partial Public Class TArticulo
             Sql.Where(New TField("A", "Bitacora_id"), OperadoresFiltros.Mayor, New TValue(0))
 
             ' Both date bounds are inclusive.
-            Sql.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorIgualQue, New TValue(Param.FechaDesde))
-            Sql.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MenorIgualQue, New TValue(Param.FechaHasta))
+            Sql.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Sql.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             If Param.Tipo_Precio = 1 Then
                 ' The change is new price over old price minus one, so a rise from 100 to 110
@@ -75,7 +75,7 @@ Partial Public Class TArticulo
             Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            Sql.OrdenBy("A", "Bitacora_Fecha", TipoOrden.Asc)
+            Sql.OrdenBy("A", "Bitacora_Fecha", TipoOrden.Ascendente)
 
             If Sql.Open Then
                 ' _Eof is true when the range has no qualifying changes. This still counts as a
@@ -148,9 +148,9 @@ Partial Public Class TArticulo
 
             ' Builds a date from the current year joined to Temporada_Inicia, read with style 112
             ' (yyyymmdd). Temporada_Inicia must therefore hold the four month-and-day digits.
-            Dim ObjFechaActual As New TConvertToDatetime(New TConcat(New TConvertToString(New TDatePart(New TField("Getdate()"), PartOfDate.anio, ""), ""), New TField("Temporada_Inicia"), ""), "112") 'date vigencia inicial
+            Dim ObjFechaActual As New TConvertToDatetime(New TConcat(New TConvertToString(New TDatePart(New TField("Getdate()"), PartOfDate.YYYY, ""), ""), New TField("Temporada_Inicia"), ""), "112") 'date vigencia inicial
 
-            Dim ObjFechaFinal As New TDateADD(New TField("Getdate()"), New TValue(90), PartOfDate.dia, "")
+            Dim ObjFechaFinal As New TDateADD(New TField("Getdate()"), New TValue(90), PartOfDate.DD, "")
 
 
             Sql.Selected(New TField("A", "Temporada_Id", "Temporada_Id"))
@@ -162,8 +162,8 @@ Partial Public Class TArticulo
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Sql.Where(New TField("A", "Temporada_Id"), OperadoresFiltros.Igual, New TField("B", "Temporada_Id"))
             ' Keeps seasons whose start in the current year falls between now and 90 days ahead.
-            Sql.Where(ObjFechaActual, OperadoresFiltros.MayorIgualQue, New TField("Getdate()"))
-            Sql.Where(ObjFechaActual, OperadoresFiltros.MenorIgualQue, ObjFechaFinal)
+            Sql.Where(ObjFechaActual, OperadoresFiltros.MayorOIgual, New TField("Getdate()"))
+            Sql.Where(ObjFechaActual, OperadoresFiltros.MenorOIgual, ObjFechaFinal)
 
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))

@@ -53,9 +53,9 @@ Partial Public Class TArticulo
                         mTUpdate.Where(New TField("Articulo_Id"), ,
                                                New TValue(pArticulo1_Id))
                     Else
-                        mTUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Mayor_o_Igual,
+                        mTUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.MayorOIgual,
                                                    New TValue(pArticulo1_Id))
-                        mTUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Menor_o_Igual,
+                        mTUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.MenorOIgual,
                                                    New TValue(pArticulo2_Id))
                     End If
 
@@ -86,9 +86,9 @@ Partial Public Class TArticulo
                         mTUpdate.Where(New TField("A", "Articulo_Id"), ,
                                                New TValue(pArticulo1_Id))
                     Else
-                        mTUpdate.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Mayor_o_Igual,
+                        mTUpdate.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.MayorOIgual,
                                                    New TValue(pArticulo1_Id))
-                        mTUpdate.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Menor_o_Igual,
+                        mTUpdate.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.MenorOIgual,
                                                    New TValue(pArticulo2_Id))
                     End If
 
@@ -220,17 +220,17 @@ Partial Public Class TArticulo
                 ' An axis is filtered only when both its start and end values are non-zero. A zero
                 ' on either side leaves that axis unfiltered.
                 If Param.PosicionX <> 0 And Param.PosicionXFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionX))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionXFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.MayorOIgual, New TValue(Param.PosicionX))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A1_id"), OperadoresFiltros.MenorOIgual, New TValue(Param.PosicionXFin))
                 End If
                 If Param.PosicionY <> 0 And Param.PosicionYFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionY))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionYFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.MayorOIgual, New TValue(Param.PosicionY))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A2_id"), OperadoresFiltros.MenorOIgual, New TValue(Param.PosicionYFin))
                 End If
 
                 If Param.PosicionZ <> 0 And Param.PosicionZFin <> 0 Then
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.PosicionZ))
-                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.PosicionZFin))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.MayorOIgual, New TValue(Param.PosicionZ))
+                    mTQuery.Where(New TField("B", "AxB_Posicion_A3_id"), OperadoresFiltros.MenorOIgual, New TValue(Param.PosicionZFin))
                 End If
             End If
 
@@ -248,10 +248,10 @@ Partial Public Class TArticulo
                 If sArt_Id <> Param.Articulo Then
                     mTQuery.Where(New TField("A", "Articulo_ID"), , New TValue(sArt_Id))
                 Else
-                    mTQuery.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Like, New TConjunto(Param.Articulo))
+                    mTQuery.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 End If
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                mTQuery.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                mTQuery.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             mTQuery.OrdenBy("A", "Articulo_Nombre")
@@ -293,14 +293,14 @@ Partial Public Class TArticulo
 
             ' Both joins are inner. An article with no Articulo_x_Sucursal row for the branch, or
             ' no Articulo_X_Bodega row for the warehouse, is excluded.
-            Dim oJb_Suc As New TJoin(TTipoJoin.Interna, "Articulo_x_Sucursal", "B", True)
+            Dim oJb_Suc As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
             With oJb_Suc
                 .Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Suc_Id"), , New TValue(Param.Sucursal))
                 .Where(New TField("B", "Articulo_Id"), , New TField("A", "Articulo_Id"))
             End With
 
-            Dim oJb_Bodega As New TJoin(TTipoJoin.Interna, "Articulo_X_Bodega", "C", True)
+            Dim oJb_Bodega As New TJoin(TTipoJoin.Inner, "Articulo_X_Bodega", "C", True)
             With oJb_Bodega
                 .Where(New TField("C", "Emp_Id"), , New TField("B", "Emp_Id"))
                 .Where(New TField("C", "Suc_Id"), , New TField("B", "Suc_Id"))

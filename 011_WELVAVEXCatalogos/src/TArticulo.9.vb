@@ -27,7 +27,7 @@ Partial Public Class TArticulo
             MyQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             MyQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             If pProveedores <> "Todos" Then
-                MyQuery.Where(New TField("B", "Prov_Id"), OperadoresFiltros.In, New TConjunto(pProveedores))
+                MyQuery.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pProveedores))
             End If
 
             Dim query As New TQuery(_Transaccion.Conexion)
@@ -37,19 +37,19 @@ Partial Public Class TArticulo
                 .From(New TFrom("Articulo_Info", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 If pNombre <> "" Then
-                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(pNombre))
+                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pNombre))
                 End If
                 If pCasas <> "Todas" Then
-                    .Where(New TField("A", "Casa_Id"), OperadoresFiltros.In, New TConjunto(pCasas))
+                    .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pCasas))
                 End If
                 ' A category of zero or less means no category filter.
                 If pCategoria_Id > 0 Then
                     .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(pCategoria_Id))
                 End If
                 If pSubcategorias <> "Todas" Then
-                    .Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.In, New TConjunto(pSubcategorias))
+                    .Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pSubcategorias))
                 End If
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, Nothing, MyQuery)
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, Nothing, MyQuery)
                 .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             End With
             If query.Open() Then
@@ -91,10 +91,10 @@ Partial Public Class TArticulo
                     If ArtEquivalente <> Param.Articulo Then 'Se cambio por otro articulo equivalente
                         .Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(ArtEquivalente))
                     Else 'No hay articulo equivalente o la consulta no viene por articulo mapeado
-                        .Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Like, New TConjunto(Param.Articulo))
+                        .Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                     End If
                 ElseIf Param.TipoFiltro = TParam.Nombre Then 'Si es por nombre
-                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
@@ -187,8 +187,8 @@ Partial Public Class TArticulo
                 .From(JEspecificaciones_Custom)
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 ' The search text is tried against both the article id and the name.
-                .WhereOR(New TField("E", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(pValor_Busqueda))
-                .WhereOR(New TField("E", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(pValor_Busqueda))
+                .WhereOR(New TField("E", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(pValor_Busqueda))
+                .WhereOR(New TField("E", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor_Busqueda))
                 .OrdenBy("E", "Articulo_Nombre", TipoOrden.Ascendente)
             End With
 

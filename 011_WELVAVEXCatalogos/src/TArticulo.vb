@@ -217,13 +217,13 @@ Partial Public Class TArticulo
 
             spStore.ResultData = True
             spStore.SpName = "INV_Prefactura_BuscarArt"
-            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Empresa), WELVAVEX.AccesoDatos.TTipoParamSP.Params)
-            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Sucursal), WELVAVEX.AccesoDatos.TTipoParamSP.Params)
-            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bodega), WELVAVEX.AccesoDatos.TTipoParamSP.Params)
+            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Empresa), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Sucursal), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bodega), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
             ' Parameters are positional. Their order must match the stored procedure's parameter
             ' list: empresa, sucursal, bodega, nombre, cliente.
-            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Nombre), WELVAVEX.AccesoDatos.TTipoParamSP.Params) 'En esta opcion se envia el nombre del Articulo
-            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Cliente), WELVAVEX.AccesoDatos.TTipoParamSP.Params)
+            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Nombre), WELVAVEX.AccesoDatos.TTipoParamSP.Input) 'En esta opcion se envia el nombre del Articulo
+            spStore.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Cliente), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
 
             If Not (spStore.Execute) Then
                 WELVAVEX.MENSAJES.Save_Msg(Me, spStore.MSG_Error, "BuscarXNombre")

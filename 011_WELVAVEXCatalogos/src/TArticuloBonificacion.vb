@@ -288,7 +288,7 @@ Public Class TArticuloBonificacion : Inherits TManagerTable
             ' tier's bonus, aliased back to Bonificacion_Bonificacion so Record_Load reads it
             ' like a stored bonus. For a requested 7 with tiers 5, 10 and 20, the tier 10 is
             ' picked, giving 7 Mod 10 = 7 plus that tier's bonus.
-            Dim X As New TExpOperation(New TRound(New TExpOperation(New TValue(_cols.Cantidad), OperacionExp.Mod, New TField("A", "Bonificacion_Cantidad")), 0, 1), OperacionExp.Mas, New TField("A", "Bonificacion_Bonificacion"), "Bonificacion_Bonificacion")
+            Dim X As New TExpOperation(New TRound(New TExpOperation(New TValue(_cols.Cantidad), OperacionExp.Mod, New TField("A", "Bonificacion_Cantidad")), 0, 1), OperacionExp.Suma, New TField("A", "Bonificacion_Bonificacion"), "Bonificacion_Bonificacion")
             olist.Top = 1
             olist.Selected(New TField("A", "Emp_id"))     'Requerido
             olist.Selected(New TField("A", "Articulo_id"))     'Req
@@ -302,7 +302,7 @@ Public Class TArticuloBonificacion : Inherits TManagerTable
             olist.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_cols.Prov_Id))      'req
             ' Only tiers at or above the requested quantity qualify. Ascending order with Top
             ' 1 picks the smallest of them, so a quantity above every tier finds no row.
-            olist.Where(New TField("A", "Bonificacion_Cantidad"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_cols.Cantidad))      'req
+            olist.Where(New TField("A", "Bonificacion_Cantidad"), OperadoresFiltros.MayorOIgual, New TValue(_cols.Cantidad))      'req
             olist.OrdenBy(New TField("A", "Bonificacion_Cantidad"), TipoOrden.Ascendente)
             If olist.Open Then
                 If olist.RowCount > 0 Then

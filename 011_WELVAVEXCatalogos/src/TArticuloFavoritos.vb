@@ -87,9 +87,9 @@ Public Class TArticuloFavoritos
                 .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
                 .SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Execute) Then
                     Return True
@@ -117,9 +117,9 @@ Public Class TArticuloFavoritos
             With pCommand
                 .Table = "PV_Favoritos_Articulos"
                 ' ahora los campos de la condicion
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Execute) Then
 
@@ -131,9 +131,9 @@ Public Class TArticuloFavoritos
                         .SetValue("Articulo_Orden", New TExpOperation(New TField("Articulo_Orden"), OperacionExp.Resta, New TValue(1)))
 
                         ' ahora los campos de la condicion
-                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
+                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
                         ' Only rows after the removed position move; rows before it keep their
                         ' numbers.
                         .Where(New TField("Articulo_Orden"), OperadoresFiltros.Mayor, New TValue(_Cols.Articulo_Orden))
@@ -195,9 +195,9 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Open = True) Then
                     If (.RowCount > 0) Then
@@ -244,16 +244,16 @@ Public Class TArticuloFavoritos
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
                 .From(New TFrom("Articulo", "B", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Empresa))
-                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Categoria))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
 
                 ' Articulo is joined on both company and article id, so a favourite whose article
                 ' row is missing does not appear.
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igualdad, New TField("B", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
                 If (Param.TipoFiltro = AccesoTablas.TParam.PorId) Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Id))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf (Param.TipoFiltro = AccesoTablas.TParam.PorNombre) Then
                     .Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
@@ -295,8 +295,8 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Empresa))
-                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Categoria))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
 
                 .OrdenBy(New TField("A", "Articulo_Orden"), TipoOrden.Ascendente)
 
@@ -403,8 +403,8 @@ Public Class TArticuloFavoritos
             With pCommand
                 .Table = "PV_Favoritos_Articulos"
                 ' ahora los campos de la condicion
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
                 ' ahora ejecuto la sentencia
                 If (.Execute) Then
                     ' bitacora
@@ -450,9 +450,9 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Open) Then
 
@@ -475,9 +475,9 @@ Public Class TArticuloFavoritos
                             .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                             ' ahora los campos de la condicion
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.Igualdad, New TValue(pOrdenSig))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.Igual, New TValue(pOrdenSig))
 
                             If (.Execute) Then
 
@@ -489,11 +489,11 @@ Public Class TArticuloFavoritos
                                     .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                                     ' ahora los campos de la condicion
-                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
                                     ' The item itself is matched by Articulo_Id, because its old
                                     ' position now belongs to the neighbour.
-                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                                     If (.Execute) Then
                                         Return True
@@ -539,9 +539,9 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Open) Then
 
@@ -559,10 +559,10 @@ Public Class TArticuloFavoritos
                             .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                             ' ahora los campos de la condicion
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
-                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.Mayor_Igual, New TValue(pOrdenSig))
+                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.MayorOIgual, New TValue(pOrdenSig))
                             ' The strict Menor bound keeps the item itself out of the shift; it is
                             ' set separately below.
                             .Where(New TField("Articulo_Orden"), OperadoresFiltros.Menor, New TValue(pOrdenAct))
@@ -576,11 +576,11 @@ Public Class TArticuloFavoritos
                                     .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                                     ' ahora los campos de la condicion
-                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
                                     ' Matched by Articulo_Id, because after the shift another row
                                     ' holds the item's old position.
-                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                                     If (.Execute) Then
                                         Return True
@@ -625,9 +625,9 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Open) Then
 
@@ -642,8 +642,8 @@ Public Class TArticuloFavoritos
                             ' positions 3, 4 and 5 become 2, 3 and 4, and the item takes 5.
                             .Selected(New TMax(New TField("A", "Articulo_Orden"), "Articulo_Orden"))
                             .From(New TFrom("PV_Favoritos_Articulos", "A", True))
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
                             If (.Open) Then
 
@@ -657,8 +657,8 @@ Public Class TArticuloFavoritos
                                         .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                                         ' ahora los campos de la condicion
-                                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
                                         ' Only rows after the item move; the item and the rows
                                         ' above it are untouched here.
                                         .Where(New TField("Articulo_Orden"), OperadoresFiltros.Mayor, New TValue(pOrdenAct))
@@ -675,9 +675,9 @@ Public Class TArticuloFavoritos
                                                 .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                                                 ' ahora los campos de la condicion
-                                                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                                                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                                                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                                                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                                                 If (.Execute) Then
                                                     Return True
@@ -728,9 +728,9 @@ Public Class TArticuloFavoritos
 
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If (.Open) Then
 
@@ -753,9 +753,9 @@ Public Class TArticuloFavoritos
                             .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                             ' ahora los campos de la condicion
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.Igualdad, New TValue(pOrdenSig))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                            .Where(New TField("Articulo_Orden"), OperadoresFiltros.Igual, New TValue(pOrdenSig))
 
                             If (.Execute) Then
 
@@ -767,11 +767,11 @@ Public Class TArticuloFavoritos
                                     .SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
 
                                     ' ahora los campos de la condicion
-                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                    .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
                                     ' Matched by Articulo_Id, because the neighbour now holds the
                                     ' item's old position.
-                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                                     If (.Execute) Then
                                         Return True
@@ -891,9 +891,9 @@ Public Class TArticuloFavoritos
                     With pCommand
                         .Table = "PV_Favoritos_Articulos"
                         ' ahora los campos de la condicion
-                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
+                        .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
 
                         If (.Execute) Then
@@ -903,9 +903,9 @@ Public Class TArticuloFavoritos
                                 .Table = "PV_Favoritos_Articulos"
                                 .SetValue("Articulo_Orden", New TExpOperation(New TField("Articulo_Orden"), OperacionExp.Resta, New TValue(1)))
                                 ' ahora los campos de la condicion
-                                .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
-                                .Where(New TField("Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
+                                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+                                .Where(New TField("Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
                                 .Where(New TField("Articulo_Orden"), OperadoresFiltros.Mayor, New TValue(_Cols.Articulo_Orden))
 
                                 If (.Execute) Then
@@ -1040,21 +1040,21 @@ Public Class TArticuloFavoritos
             ' relaciondo articulo sucursal bodega
             Dim J_Articulo_Sucursal As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "B", True)
             With J_Articulo_Sucursal
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igualdad, New TField("B", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             End With
 
             Dim J_Articulo_Sucursal_bodega As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "C", True)
             With J_Articulo_Sucursal_bodega
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("C", "Emp_Id"))
-                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igualdad, New TField("C", "Suc_Id"))
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igualdad, New TField("C", "Articulo_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
             Dim Join_Articulos As New TJoin(TTipoJoin.Left, "PV_Favoritos_Articulos", "D", True)
             With Join_Articulos
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("D", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igualdad, New TField("D", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
             End With
 
             Dim Query_Precio As New TQuery(_Transaccion.Conexion)
@@ -1088,16 +1088,16 @@ Public Class TArticuloFavoritos
                 .From(J_Articulo_Sucursal_bodega)
                 .From(Join_Articulos)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
                 ' These filters on B, C and D sit in the WHERE, so they turn the left joins into
                 ' required matches. Only articles active for sale in the branch, with an
                 ' Articulo_x_Bodega row for the warehouse, and marked favourite in the category
                 ' are returned.
-                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igualdad, New TValue(pSuc_Id))
-                .Where(New TField("B", "AxS_Activo_Venta"), OperadoresFiltros.Igualdad, New TValue(1))
-                .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igualdad, New TValue(pBodega_Id))
-                .Where(New TField("D", "Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(pCategoria_Id))
+                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("B", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
+                .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Id))
+                .Where(New TField("D", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(pCategoria_Id))
 
                 If (.Open) Then
 
@@ -1132,20 +1132,20 @@ Public Class TArticuloFavoritos
                         ' puesto que las tablas de articulos están todas anexadas en las descripciones.
                         Dim d_J_Impuesto_Sucursal As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "B", True)
                         With d_J_Impuesto_Sucursal
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igualdad, New TField("B", "Impuesto_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
                         End With
-                        Dim d_J_Impuesto_Clientes As New TJoin(TTipoJoin.XInner, "Impuesto_Exento_Cliente", "C", True)
+                        Dim d_J_Impuesto_Clientes As New TJoin(TTipoJoin.Inner, "Impuesto_Exento_Cliente", "C", True)
                         With d_J_Impuesto_Clientes
-                            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("C", "Emp_Id"))
-                            .Where(New TField("B", "Impuesto_Id"), OperadoresFiltros.Igualdad, New TField("C", "Impuesto_Id"))
-                            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igualdad, New TValue(pCliente_Id))
+                            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                            .Where(New TField("B", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("C", "Impuesto_Id"))
+                            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente_Id))
                         End With
-                        Dim d_J_Impuesto_T_Cliente As New TJoin(TTipoJoin.XInner, "Impuesto_Exento_Tipo_Cliente", "D", True)
+                        Dim d_J_Impuesto_T_Cliente As New TJoin(TTipoJoin.Inner, "Impuesto_Exento_Tipo_Cliente", "D", True)
                         With d_J_Impuesto_T_Cliente
-                            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("D", "Emp_Id"))
-                            .Where(New TField("B", "Impuesto_Id"), OperadoresFiltros.Igualdad, New TField("D", "Impuesto_Id"))
-                            .Where(New TField("D", "Tipo_Id"), OperadoresFiltros.Igualdad, New TValue(pTipo_Cliente_Id))
+                            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                            .Where(New TField("B", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("D", "Impuesto_Id"))
+                            .Where(New TField("D", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(pTipo_Cliente_Id))
                         End With
                         Dim d_Q_impuesto As New TQuery(_Transaccion.Conexion)
                         With d_Q_impuesto
@@ -1159,15 +1159,15 @@ Public Class TArticuloFavoritos
                             .From(d_J_Impuesto_Clientes)
                             .From(d_J_Impuesto_T_Cliente)
 
-                            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igualdad, New TValue(pSuc_Id))
-                            .Where(New TField("B", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igualdad, New TValue(1))
+                            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                            .Where(New TField("B", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
                             ' Keeps only rows where the exemption join for this customer found no
                             ' tax id, so a tax the customer is exempt from is left out of the sum.
                             ' The next line does the same for the customer type.
-                            .Where(New TIsNull(New TField("C", "Impuesto_Id"), New TValue(0)), OperadoresFiltros.Igualdad, New TValue(0))
-                            .Where(New TIsNull(New TField("D", "Impuesto_Id"), New TValue(0)), OperadoresFiltros.Igualdad, New TValue(0))
+                            .Where(New TIsNull(New TField("C", "Impuesto_Id"), New TValue(0)), OperadoresFiltros.Igual, New TValue(0))
+                            .Where(New TIsNull(New TField("D", "Impuesto_Id"), New TValue(0)), OperadoresFiltros.Igual, New TValue(0))
 
-                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Articulos))
+                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Articulos))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1199,15 +1199,15 @@ Public Class TArticuloFavoritos
                         ' ahora debo ir por los precios de lista precio
                         Dim q_lista_precio As New TJoin(TTipoJoin.Left, "PV_Lista_Precios_Detalle", "B", True)
                         With q_lista_precio
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igualdad, New TField("B", "ListaP_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TField("B", "ListaP_Id"))
 
                         End With
 
                         Dim q_lista_cliente As New TJoin(TTipoJoin.Left, "PV_Lista_Precios_Clientes", "C", True)
                         With q_lista_cliente
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("C", "Emp_Id"))
-                            .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igualdad, New TField("C", "ListaP_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                            .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TField("C", "ListaP_Id"))
 
                         End With
 
@@ -1221,23 +1221,23 @@ Public Class TArticuloFavoritos
                             .From(q_lista_precio)
                             .From(q_lista_cliente)
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                             ' Only price lists assigned to this customer are read.
-                            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igualdad, New TValue(pCliente_Id))
+                            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente_Id))
 
                             ' Dates are compared as yyyyMMdd strings, so the time of day is
                             ' ignored. Both the first and the last day of the list count as valid.
                             .Where(New TDateTOString(New TField("A", "ListaP_Desde"), FormatoFechas.yyyyMMdd), _
-                            OperadoresFiltros.Menor_Igual, New TValue(Format(Now, "yyyyMMdd")))
+                            OperadoresFiltros.MenorOIgual, New TValue(Format(Now, "yyyyMMdd")))
 
 
                             .Where(New TDateTOString(New TField("A", "ListaP_Hasta"), FormatoFechas.yyyyMMdd), _
-                            OperadoresFiltros.Mayor_Igual, New TValue(Format(Now, "yyyyMMdd")))
+                            OperadoresFiltros.MayorOIgual, New TValue(Format(Now, "yyyyMMdd")))
 
 
-                            .Where(New TField("A", "ListaP_Activa"), OperadoresFiltros.Igualdad, New TValue(1))
+                            .Where(New TField("A", "ListaP_Activa"), OperadoresFiltros.Igual, New TValue(1))
                             ' solo los precios del articulo involucrado
-                            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Articulos))
+                            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Articulos))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1277,8 +1277,8 @@ Public Class TArticuloFavoritos
                         ' ahora debo ir sobre los descuentos
                         Dim Descuento_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
                         With Descuento_Sucursal
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igualdad, New TField("B", "Descuento_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
                         End With
                         Dim Lista_descuentos_sucursal As New List(Of TDescuentoActivo)
                         Dim Q_DesSuc As New TQuery(_Transaccion.Conexion)
@@ -1292,37 +1292,37 @@ Public Class TArticuloFavoritos
                             .From(New TFrom("Descuento_Venta", "A", True))
                             .From(Descuento_Sucursal)
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                             ' Id 0 is left out here. The customer discount below uses 0 as its id,
                             ' so it can never be taken for a branch discount.
                             .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Mayor, New TValue(0))
                             .Where(New TDateTOString(New TField("A", "Descuento_Fecha_Inicio"), FormatoFechas.yyyyMMdd), _
-                            OperadoresFiltros.Menor_Igual, New TValue(Format(Now, "yyyyMMdd")))
+                            OperadoresFiltros.MenorOIgual, New TValue(Format(Now, "yyyyMMdd")))
 
 
                             .Where(New TDateTOString(New TField("A", "Descuento_Fecha_Final"), FormatoFechas.yyyyMMdd), _
-                            OperadoresFiltros.Mayor_Igual, New TValue(Format(Now, "yyyyMMdd")))
+                            OperadoresFiltros.MayorOIgual, New TValue(Format(Now, "yyyyMMdd")))
 
                             ' HH:mm:ss strings compare correctly as text because both sides are
                             ' fixed-width 24-hour times.
                             .Where(New TDateTOString(New TField("A", "Descuento_Hora_Inicio"), FormatoFechas.HHmmss), _
-                            OperadoresFiltros.Menor_Igual, New TValue(Format(Now, "HH:mm:ss")))
+                            OperadoresFiltros.MenorOIgual, New TValue(Format(Now, "HH:mm:ss")))
 
 
                             .Where(New TDateTOString(New TField("A", "Descuento_Hora_Final"), FormatoFechas.HHmmss), _
-                            OperadoresFiltros.Mayor_Igual, New TValue(Format(Now, "HH:mm:ss")))
+                            OperadoresFiltros.MayorOIgual, New TValue(Format(Now, "HH:mm:ss")))
 
-                            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igualdad, New TValue(pSuc_Id))
+                            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
 
                             ' Each day flag is tested against pDia, which is written into the SQL
                             ' text as a plain number.
-                            .WhereOR(New TField("", "(" & pDia & " = 1 And Descuento_Dia1"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 2 And Descuento_Dia2"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 3 And Descuento_Dia3"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 4 And Descuento_Dia4"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 5 And Descuento_Dia5"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 6 And Descuento_Dia6"), OperadoresFiltros.Igualdad, New TField("", "1)"))
-                            .WhereOR(New TField("", "(" & pDia & " = 7 And Descuento_Dia7"), OperadoresFiltros.Igualdad, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 1 And Descuento_Dia1"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 2 And Descuento_Dia2"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 3 And Descuento_Dia3"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 4 And Descuento_Dia4"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 5 And Descuento_Dia5"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 6 And Descuento_Dia6"), OperadoresFiltros.Igual, New TField("", "1)"))
+                            .WhereOR(New TField("", "(" & pDia & " = 7 And Descuento_Dia7"), OperadoresFiltros.Igual, New TField("", "1)"))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1378,9 +1378,9 @@ Public Class TArticuloFavoritos
 
                             .From(New TFrom("Descuento_Venta_Articulo", "A", True))
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
-                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.In, New TConjunto(_Descuentos))
-                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Articulos_Sin_Lista_Precio))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Descuentos))
+                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Articulos_Sin_Lista_Precio))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1443,12 +1443,12 @@ Public Class TArticuloFavoritos
                             ' article of each listed category, not only for the favourites.
                             .From(New TFrom("Articulo", "B", True))
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igualdad, New TField("B", "Categoria_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B", "Categoria_Id"))
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
-                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.In, New TConjunto(_Descuentos))
-                            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.In, New TConjunto(_Categorias))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Descuentos))
+                            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Categorias))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1509,12 +1509,12 @@ Public Class TArticuloFavoritos
                             ' article of each listed department, not only for the favourites.
                             .From(New TFrom("Articulo", "B", True))
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igualdad, New TField("B", "Depto_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("B", "Depto_Id"))
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
-                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.In, New TConjunto(_Descuentos))
-                            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.In, New TConjunto(_Departamentos))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Descuentos))
+                            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.En, New TConjunto(_Departamentos))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1564,9 +1564,9 @@ Public Class TArticuloFavoritos
 
                         Dim Join_Desc_Proveedor As New TJoin(TTipoJoin.Left, "Descuento_Venta_Proveedor", "B", True)
                         With Join_Desc_Proveedor
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                            .Where(New TField("B", "Descuento_Id"), OperadoresFiltros.In, New TConjunto(_Descuentos))
-                            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igualdad, New TField("B", "Prov_Id"))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                            .Where(New TField("B", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Descuentos))
+                            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TField("B", "Prov_Id"))
                         End With
 
                         Dim Q_DesProv As New TQuery(_Transaccion.Conexion)
@@ -1582,8 +1582,8 @@ Public Class TArticuloFavoritos
                             .From(New TFrom("Articulo_x_Proveedor", "A", True))
                             .From(Join_Desc_Proveedor)
 
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
-                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Articulos_Sin_Lista_Precio))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Articulos_Sin_Lista_Precio))
 
                             If (.Open) Then
                                 If (.RowCount > 0) Then
@@ -1639,8 +1639,8 @@ Public Class TArticuloFavoritos
 
 
                             .From(New TFrom("Cliente", "A", True))
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(pEmp_Id))
-                            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igualdad, New TValue(pCliente_Id))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente_Id))
                             .Where(New TField("A", "Cliente_Descuento"), OperadoresFiltros.Mayor, New TValue(0))
 
                             If (.Open) Then
@@ -1799,10 +1799,10 @@ Public Class TArticuloFavoritos
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
                 .From(New TFrom("Articulo", "B", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(Param.Empresa))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igualdad, New TField("B", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
                 .Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
@@ -1982,8 +1982,8 @@ Public Class TArticuloFavoritos
 
                 .Selected(New TField("A", "Consecutivo"))
                 .From(New TFrom("PV_Favoritos_Articulos", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
                 .OrdenBy(New TField("A", "Articulo_Orden"), TipoOrden.Ascendente)
 
@@ -2022,8 +2022,8 @@ Public Class TArticuloFavoritos
             .Selected(New TMax(New TField("A", "Articulo_Orden"), "Maximo"))
             .From(New TFrom("PV_Favoritos_Articulos", "A", True))
 
-            .Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Categoria_Id))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
             If (.Open) Then
                 ' MAX returns one row even when nothing matches, and its value is null; that is

@@ -483,7 +483,7 @@ Public Class TArticuloGaleria
             _query.From(New TFrom("Articulo_Galeria", True))
             ' Not run here. It serves as the delete's subquery: names of gallery rows outside the
             ' kept ids.
-            _query.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.NotIn, New TConjunto(pids))
+            _query.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.No_En, New TConjunto(pids))
             'ELIMINA LAS IMAGENES DEL DIRECTORIO
             Dim _delete As New TDelete(_Transaccion.Conexion)
             _delete.Table = "Articulo_Imagenes"
@@ -492,7 +492,7 @@ Public Class TArticuloGaleria
             ' With no ids to keep, the path filter is left off and every image row of the article
             ' is deleted.
             If pids <> "" Then
-                _delete.Where(New TField("Imagen_Path"), OperadoresFiltros.[In], Nothing, _query)
+                _delete.Where(New TField("Imagen_Path"), OperadoresFiltros.En, Nothing, _query)
             End If
             If Not _delete.Execute Then
                 Throw New Exception(_delete.MSG_Error)
@@ -515,8 +515,8 @@ Public Class TArticuloGaleria
                 _Modify.Into("Imagen_Fec_Actualizacion", New TValue(Now))
 
                 _Modify.From(New TFrom("Articulo_Galeria", True))
-                _Modify.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.[In], New TConjunto(pids))
-                _Modify.Where(New TField("Nombre"), OperadoresFiltros.NotIn, Nothing, _query)
+                _Modify.Where(New TField("Articulo_Galeria_Id"), OperadoresFiltros.En, New TConjunto(pids))
+                _Modify.Where(New TField("Nombre"), OperadoresFiltros.No_En, Nothing, _query)
                 If Not _Modify.Execute Then
                     _MsgError = _Modify.MSG_Error
                     Return False

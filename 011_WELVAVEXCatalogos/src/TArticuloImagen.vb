@@ -919,10 +919,10 @@ Public Class TArticuloImagen
             ' is active only if today falls between its start and end dates and the current
             ' time falls between Hora_Inicio and Hora_Final. A window such as 22:00 to 02:00
             ' therefore never matches.
-            cmdSelect.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
-            cmdSelect.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
             ' Picks the weekday flag column. DayOfWeek counts Sunday as 0, so Sunday is
             ' remapped to 7 and the columns run Descuento_Dia1 (Monday) to Descuento_Dia7
             ' (Sunday). On a Wednesday this filters Descuento_Dia3 <> 0.
@@ -952,10 +952,10 @@ Public Class TArticuloImagen
 
             cmdSelect1.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect1.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect1.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect1.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect1.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
-            cmdSelect1.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect1.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect1.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect1.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect1.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect1.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
 
             cmdSelect1.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
@@ -980,10 +980,10 @@ Public Class TArticuloImagen
 
             cmdSelect2.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect2.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect2.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect2.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect2.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
-            cmdSelect2.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect2.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect2.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect2.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect2.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect2.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
 
             cmdSelect2.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
@@ -1011,10 +1011,10 @@ Public Class TArticuloImagen
 
             cmdSelect3.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             cmdSelect3.Where(New TField("D", "Descuento_id"), OperadoresFiltros.Mayor, New TValue(0))
-            cmdSelect3.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect3.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
-            cmdSelect3.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
-            cmdSelect3.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect3.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect3.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+            cmdSelect3.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+            cmdSelect3.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
             cmdSelect3.Where(New TField("D", CStr("Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), OperadoresFiltros.Diferente, New TValue(0))
 
             cmdSelect3.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))

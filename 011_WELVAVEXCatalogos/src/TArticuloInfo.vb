@@ -113,7 +113,7 @@ Public Class TArticuloInfo
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("Articulo_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -163,7 +163,7 @@ Public Class TArticuloLote
                 ' A Nombre filter does a pattern match on the article id, an Id filter matches
                 ' Consecutivo exactly, and any other filter type limits by company only.
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Consecutivo"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
@@ -198,7 +198,7 @@ Public Class TArticuloLote
             Dim ObjData As New TQuery(_Transaccion.Conexion)
 
             ' The inner join leaves out lots with no matching article in the same company.
-            Dim Art As New TJoin(TTipoJoin.InnerJoin, "Articulo", "B", True)
+            Dim Art As New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
             Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
@@ -219,10 +219,10 @@ Public Class TArticuloLote
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Param.TipoFiltro = TParam.Id Then
-                    .Where(New TField("A", "Lote_Numero + B.Articulo_Id + B.Articulo_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Lote_Numero + B.Articulo_Id + B.Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
                 If Param.Articulo <> "" Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Semejante, New TConjunto(Param.Articulo))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 End If
 
                 .OrdenBy(New TField("A", "Articulo_Id"), TipoOrden.Descendente)
@@ -305,13 +305,13 @@ Public Class TArticuloLote
         Try
             Dim ObjData As New TQuery(_Transaccion.Conexion)
 
-            Dim Art As New TJoin(TTipoJoin.InnerJoin, "Articulo", "B", True)
+            Dim Art As New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
             Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             ' A left join, so lots with no modifying user are still listed. TIsNull then shows
             ' "Sin Definir" in place of the user name.
-            Dim US As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "C", True)
+            Dim US As New TJoin(TTipoJoin.Left, "Seg_Usuario", "C", True)
             US.Where(New TField("A", "Lote_Usuario_Modifica"), OperadoresFiltros.Igual, New TField("C", "Usuario_Id"))
 
             ' ArticuloVence becomes "SI" when Articulo_Vence equals True and "NO" otherwise,

@@ -174,12 +174,12 @@ Public Class TArticuloSustituto
             ' Unlike Lista, this lists inactive groups as well.
             sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                sql.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.LIKE, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 sql.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
             End If
 
-            sql.OrdenBy(New TField("A", "Sustituto_Nombre"), TipoOrden.ASC)
+            sql.OrdenBy(New TField("A", "Sustituto_Nombre"), TipoOrden.Ascendente)
             If sql.Open Then
                 Me._Eof = sql.RowCount <= 0
                 Me.Clear()
@@ -217,7 +217,7 @@ Public Class TArticuloSustituto
 
             sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                sql.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.LIKE, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 sql.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
             End If
@@ -226,7 +226,7 @@ Public Class TArticuloSustituto
                 sql.Where(New TField("A", "Sustituto_Estado"), OperadoresFiltros.IGUAL, New TValue("SI"))
             End If
 
-            sql.OrdenBy(New TField("A", "Sustituto_Nombre"), TipoOrden.ASC)
+            sql.OrdenBy(New TField("A", "Sustituto_Nombre"), TipoOrden.Ascendente)
             If sql.Open Then
                 L = (From A In sql.Data.Rows Select New TRegArticuloSustituto With {.Sustituto_Id = A("Id"), .Sustituto_Nombre = A("Nombre"), .Sustituto_Estado = A("Activa")}).ToList
             Else

@@ -275,7 +275,7 @@ Partial Public Class TArticuloXBodega
             Q.Where(New TField("B", "Bodega_Id"), , New TValue(Param.Bodega))
             ' Filters by the whole Param.Articulos set in one query, returning one row per item
             ' that has an Articulo_X_Bodega row in that branch and warehouse.
-            Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(Param.Articulos))
+            Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(Param.Articulos))
 
             If Q.Open Then
                 _Eof = (Q.RowCount <= 0)

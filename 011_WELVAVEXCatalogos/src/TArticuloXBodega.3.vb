@@ -30,7 +30,7 @@ Partial Public Class TArticuloXBodega
             Query1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(ParamS1.Empresa))
             Query1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(ParamS1.Sucursal))
             Query1.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(ParamS1.Bodega))
-            Query1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(ParamS1.Articulos))
+            Query1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(ParamS1.Articulos))
 
             Query2.Selected(New TField("B", "Articulo_Id"))
             Query2.Selected(New TConcat(New TConcat(New TField("B", "AxB_Posicion_A1", "A1"), New TField("B", "AxB_Posicion_A2", "A2"), "A12", "-"), New TField("B", "AxB_Posicion_A3", "A3"), "Posicion1", "-"))
@@ -41,7 +41,7 @@ Partial Public Class TArticuloXBodega
             Query2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(ParamS2.Empresa))
             Query2.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(ParamS2.Sucursal))
             Query2.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(ParamS2.Bodega))
-            Query2.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(ParamS2.Articulos))
+            Query2.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(ParamS2.Articulos))
 
             ' Origin rows are added first, then destination rows.
             Unions.AddSql(Query1)
@@ -116,7 +116,7 @@ Partial Public Class TArticuloXBodega
             Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.ASC)
+            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If Query.Open Then
                 _Eof = Query.RowCount <= 0
@@ -177,7 +177,7 @@ Partial Public Class TArticuloXBodega
             Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.ASC)
+            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If Query.Open Then
                 _Eof = Query.RowCount <= 0

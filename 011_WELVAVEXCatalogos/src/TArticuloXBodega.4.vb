@@ -318,8 +318,8 @@ Partial Public Class TArticuloXBodega
         ' Both bounds apply once either is positive. Desde 0 with hasta 50 selects stock 0..50.
         ' Desde 10 with hasta 0 selects no row.
         If pExistencia_desde > 0 Or pExistencia_hasta > 0 Then
-            oData.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pExistencia_desde))
-            oData.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.Menor_Igual_Que, New TValue(pExistencia_hasta))
+            oData.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(pExistencia_desde))
+            oData.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(pExistencia_hasta))
         End If
 
         ' The supplier join keeps only items that this supplier carries for the same company.

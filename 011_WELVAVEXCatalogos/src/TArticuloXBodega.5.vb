@@ -52,8 +52,8 @@ Partial Public Class TArticuloXBodega
         ' When either bound is above zero, both are applied. With desde 5 and hasta 0, no row can
         ' match.
         If pExistencia_desde > 0 Or pExistencia_hasta > 0 Then
-            qProveedor.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.Mayor_Igual, New TValue(pExistencia_desde))
-            qProveedor.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.Menor_Igual, New TValue(pExistencia_hasta))
+            qProveedor.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(pExistencia_desde))
+            qProveedor.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(pExistencia_hasta))
         End If
 
         If pProv_id > 0 Then
@@ -96,7 +96,7 @@ Partial Public Class TArticuloXBodega
             If Param.TipoFiltro = TParam.Clave Then
                 pQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                pQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                pQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Param.Categoria > 0 Then pQuery.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Categoria))
             If Param.Subcategoria > 0 Then pQuery.Where(New TField("B", "SubCategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Subcategoria))

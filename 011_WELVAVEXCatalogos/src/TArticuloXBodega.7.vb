@@ -44,44 +44,44 @@ Partial Public Class TArticuloXBodega
             q.From(New TFrom("Tipo_Sucursal", "G", True))
 #End Region
 #Region "WHERE"
-            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-            q.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+            q.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ' Ids of 0 or below are left out at every level of the hierarchy.
-            q.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.opMayor, New TValue(0))
+            q.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            q.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            q.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("B", "Nivel1_Id"))
-            q.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.opMayor, New TValue(0))
+            q.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            q.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+            q.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            q.Where(New TField("D", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-            q.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel1_Id"))
-            q.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel2_Id"))
-            q.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.opMayor, New TValue(0))
+            q.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            q.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+            q.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
+            q.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
             ' -------------------------
             ' Filtro de Sucursales  
             ' -------------------------
-            q.Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-            q.Where(New TField("E", "Suc_Id"), OperadoresFiltros.opMayor, New TValue(0))
-            q.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.opIgual, New TValue(Param.EsCedi))
-            q.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel1_Id"))
-            q.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel2_Id"))
-            q.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel3_Id"))
+            q.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            q.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+            q.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
+            q.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+            q.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+            q.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
 
-            q.Where(New TField("F", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E", "Emp_Id"))
-            q.Where(New TField("F", "Suc_Id"), OperadoresFiltros.opIgual, New TField("E", "Suc_Id"))
-            q.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.opMayor, New TValue(0))
+            q.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            q.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+            q.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.Mayor, New TValue(0))
             ' ------------------------
             ' Filtro de Tipo de Elemento 
             ' ------------------------
-            q.Where(New TField("G", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E", "Emp_Id"))
+            q.Where(New TField("G", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             ' Joining to the branch type table drops any branch whose type has no row for its
             ' company.
-            q.Where(New TField("G", "TipoSucursal_Id"), OperadoresFiltros.opIgual, New TField("E", "TipoSucursal_Id"))
+            q.Where(New TField("G", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("E", "TipoSucursal_Id"))
             ' A TipoElemento of 0 or less returns all branch types.
             If Param.TipoElemento > 0 Then
-                q.Where(New TField("G", "TipoSucursal_Id"), OperadoresFiltros.opIgual, New TValue(Param.TipoElemento))
+                q.Where(New TField("G", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TValue(Param.TipoElemento))
             End If
 #End Region
 
@@ -129,8 +129,8 @@ Partial Public Class TArticuloXBodega
             Dim Q As New TQuery(_Transaccion.Conexion)
             Q.Selected(New TField("A", "Articulo_Id"))
             Q.From(New TFrom("Articulo_Equivalente", "A", True))
-            Q.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-            Q.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.opIgual, New TValue(pArt_id))
+            Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Q.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
 
             If Q.Open Then
                 If Q.RowCount > 0 Then
@@ -142,8 +142,8 @@ Partial Public Class TArticuloXBodega
 
                     Q.Selected(New TField("A", "Articulo_Id"))
                     Q.From(New TFrom("Dum14", "A", True))
-                    Q.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-                    Q.Where(New TField("A", "Dum_Id"), OperadoresFiltros.opIgual, New TValue(pArt_id))
+                    Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                    Q.Where(New TField("A", "Dum_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
 
                     If Q.Open Then
                         If Q.RowCount > 0 Then
@@ -231,10 +231,10 @@ Partial Public Class TArticuloXBodega
             Q.SetValue("AxB_Posicion_B2", New TValue(_Cols.AxB_Posicion_B2))
             Q.SetValue("AxB_Posicion_B3", New TValue(_Cols.AxB_Posicion_B3))
             ' The row is matched on the full company, branch, warehouse and article key.
-            Q.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Q.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            Q.Where(New TField("Bodega_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Id))
-            Q.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+            Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Q.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Q.Execute Then
                 Return True
             Else
@@ -261,10 +261,10 @@ Partial Public Class TArticuloXBodega
             Q.SetValue("AxB_Posicion_A1", New TValue(_Cols.AxB_Posicion_A1))
             Q.SetValue("AxB_Posicion_A2", New TValue(_Cols.AxB_Posicion_A2))
             Q.SetValue("AxB_Posicion_A3", New TValue(_Cols.AxB_Posicion_A3))
-            Q.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Q.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            Q.Where(New TField("Bodega_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Id))
-            Q.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+            Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Q.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Q.Execute Then
                 Return True
             Else

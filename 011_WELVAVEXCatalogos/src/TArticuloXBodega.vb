@@ -252,7 +252,7 @@ Partial Public Class TArticuloXBodega
                 ' company, and the result must match exactly.
                 Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Q.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Q.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Q.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
@@ -302,12 +302,12 @@ Partial Public Class TArticuloXBodega
 
             If Param.TipoFiltro = TParam.Id Then
                 ' Unlike List, the equivalent code is compared with Como rather than Igual.
-                Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Como, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
+                Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' Matches the pattern against the item name joined to its code, so one search
                 ' text finds either. For name Tornillo and code T01 the compared text is
                 ' TornilloT01.
-                Q.Where(New TField("B", "Articulo_Nombre + B.Articulo_Id"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Q.Where(New TField("B", "Articulo_Nombre + B.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Q.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)

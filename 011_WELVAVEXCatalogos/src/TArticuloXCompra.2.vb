@@ -20,10 +20,10 @@ Partial Public Class TArticuloXCompra
                 Dim vSel As New TQuery(Me._Transaccion.Conexion)
                 vSel.Selected(New TField("A", "Articulo_Id"))
                 vSel.From(New TFrom("Articulo_x_Compra", "A", True))
-                vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(DR("Emp_Id")))
-                vSel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(DR("Suc_Id")))
-                vSel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(DR("Bodega_Id")))
-                vSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TValue(DR("Articulo_Id")))
+                vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(DR("Emp_Id")))
+                vSel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(DR("Suc_Id")))
+                vSel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(DR("Bodega_Id")))
+                vSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(DR("Articulo_Id")))
                 If Not vSel.Open Then
                     vError = vSel.MSG_Error
                 ElseIf vSel.RowCount <= 0 Then
@@ -56,10 +56,10 @@ Partial Public Class TArticuloXCompra
                 vUpd.SetValue("AxC_Rotacion_Minimo", New TValue(DR("AxC_Rotacion_Minimo")))
                 vUpd.SetValue("AxC_Rotacion_Maximo", New TValue(DR("AxC_Rotacion_Maximo")))
                 vUpd.SetValue("AxC_Fec_Actualizacion", New TValue(Now))
-                vUpd.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(DR("Emp_Id")))
-                vUpd.Where(New TField("Suc_Id"), OperadoresFiltros._igual, New TValue(DR("Suc_Id")))
-                vUpd.Where(New TField("Bodega_Id"), OperadoresFiltros._igual, New TValue(DR("Bodega_Id")))
-                vUpd.Where(New TField("Articulo_Id"), OperadoresFiltros._igual, New TValue(DR("Articulo_Id")))
+                vUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(DR("Emp_Id")))
+                vUpd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(DR("Suc_Id")))
+                vUpd.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(DR("Bodega_Id")))
+                vUpd.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(DR("Articulo_Id")))
                 If Not vUpd.Execute() Then
                     Me._MsgError = vUpd.MSG_Error
                     Return False

@@ -113,10 +113,10 @@ Public Class TArticuloXCompra
             Mdf.SetValue("AxC_Rotacion_Minimo", New TValue(_Cols.Rotacion_Minimo))
             Mdf.SetValue("AxC_Fec_Actualizacion", New TValue(Now))
 
-            Mdf.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Mdf.Where(New TField("Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Mdf.Where(New TField("Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Mdf.Where(New TField("Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            Mdf.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Mdf.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Mdf.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Mdf.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
 
             If Mdf.Execute Then
@@ -140,10 +140,10 @@ Public Class TArticuloXCompra
 
             Mdf.Table = "Articulo_x_Compra"
 
-            Mdf.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Mdf.Where(New TField("Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Mdf.Where(New TField("Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Mdf.Where(New TField("Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            Mdf.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Mdf.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Mdf.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Mdf.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If Mdf.Execute Then
                 Return True
@@ -194,27 +194,27 @@ Public Class TArticuloXCompra
             Sel.From(New TFrom("Articulo_x_Bodega", "C", True))
 
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TField("B", "Articulo_Id"))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            Sel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TField("A", "Articulo_Id"))
+            Sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' The active flag filters only when set. With Activo False, active and inactive rows
             ' both match.
             If _Cols.Activo Then
-                Sel.Where(New TField("A", "AxC_Activo"), OperadoresFiltros._igual, New TValue(_Cols.Activo))
+                Sel.Where(New TField("A", "AxC_Activo"), OperadoresFiltros.Igual, New TValue(_Cols.Activo))
             End If
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("C", "Emp_Id"))
-            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TField("C", "Suc_Id"))
-            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TField("C", "Bodega_Id"))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TField("C", "Articulo_Id"))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
+            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("C", "Bodega_Id"))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             ' On no rows, Col is cleared and the method returns False with "No hay datos". On a
             ' query error the message comes from the query.
@@ -268,10 +268,10 @@ Public Class TArticuloXCompra
 
             Sel.From(New TFrom("Articulo_x_Compra", "A", True))
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If Sel.Open Then
                 Me._Eof = Sel.RowCount <= 0
@@ -320,10 +320,10 @@ Public Class TArticuloXCompra
             Sel.From(New TFrom("Articulo_x_Compra", "A", True))
 
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If Sel.Open Then
                 _Lista = (From DR In Sel.Data.Rows Select New TRegArticuloXCompra With {.Emp_Id = DR("Emp_Id"),
@@ -382,31 +382,31 @@ Public Class TArticuloXCompra
             Sel.From(New TFrom("Nivel3", "D", True))
             Sel.From(New TFrom("Sucursal", "E", True))
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-            Sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            Sel.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros._MayorQ, New TValue(0))
+            Sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sel.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            Sel.Where(New TField("C", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            Sel.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros._igual, New TField("B", "Nivel1_Id"))
-            Sel.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros._MayorQ, New TValue(0))
+            Sel.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Sel.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+            Sel.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            Sel.Where(New TField("D", "Emp_Id"), OperadoresFiltros._igual, New TField("C", "Emp_Id"))
-            Sel.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros._igual, New TField("C", "Nivel1_Id"))
-            Sel.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros._igual, New TField("C", "Nivel2_Id"))
-            Sel.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros._MayorQ, New TValue(0))
+            Sel.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Sel.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+            Sel.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
+            Sel.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-            Sel.Where(New TField("E", "Emp_Id"), OperadoresFiltros._igual, New TField("D", "Emp_Id"))
-            Sel.Where(New TField("E", "Suc_Id"), OperadoresFiltros._MayorQ, New TValue(0))
-            Sel.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros._igual, New TField("D", "Nivel1_Id"))
-            Sel.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros._igual, New TField("D", "Nivel2_Id"))
-            Sel.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros._igual, New TField("D", "Nivel3_Id"))
+            Sel.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            Sel.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+            Sel.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+            Sel.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+            Sel.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
-            Sel.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden._ASC)
-            Sel.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden._ASC)
-            Sel.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden._ASC)
-            Sel.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden._ASC)
-            Sel.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden._ASC)
+            Sel.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+            Sel.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+            Sel.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+            Sel.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+            Sel.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Sel.Open Then
                 Me._Eof = Sel.RowCount <= 0
@@ -469,41 +469,41 @@ Public Class TArticuloXCompra
                 vSel.Selected(New TField("A", "Articulo_Id", "Art"))
                 vSel.From(New TFrom("Articulo_X_Compra", "A", True))
                 vSel.From(New TFrom("Articulo_Info", "B", True))
-                vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Empresa))
+                vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Empresa))
                 ' _Sucursales is passed whole as the set of an IN filter, so it must already be in
                 ' the list form TConjunto expects.
-                vSel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._in, New TConjunto(_Sucursales))
+                vSel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Sucursales))
                 ' Both an empty rotation and "T" leave the ABC class unfiltered.
                 If _Rotacion <> "" And _Rotacion <> "T" Then 'T = Todos
-                    vSel.Where(New TField("A", "AxC_ABC"), OperadoresFiltros._igual, New TValue(_Rotacion))
+                    vSel.Where(New TField("A", "AxC_ABC"), OperadoresFiltros.Igual, New TValue(_Rotacion))
                 End If
                 If _Articulo <> "" Then
                     ' An article code listed as an equivalent is replaced by its main Articulo_Id.
                     ' If no mapping is found or the lookup fails, the code is used as given.
                     _Articulo = Determina_Equivalente(_Empresa, _Articulo)
-                    vSel.Where(New TField("A", "Articulo_ID"), OperadoresFiltros._igual, New TValue(_Articulo))
+                    vSel.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(_Articulo))
                 End If
-                vSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-                vSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TField("A", "Articulo_Id"))
+                vSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                vSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 ' A value of 0 means "no filter" for category, subcategories and house, so id 0
                 ' itself cannot be selected.
                 If _Categoria > 0 Then
-                    vSel.Where(New TField("B", "Categoria_Id"), OperadoresFiltros._igual, New TValue(_Categoria))
+                    vSel.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Categoria))
                 End If
                 If _Subcategoria > 0 Then
-                    vSel.Where(New TField("B", "Subcategoria_Id"), OperadoresFiltros._igual, New TValue(_Subcategoria))
+                    vSel.Where(New TField("B", "Subcategoria_Id"), OperadoresFiltros.Igual, New TValue(_Subcategoria))
                 End If
                 If _Subcategoria2 > 0 Then
-                    vSel.Where(New TField("B", "Subcategoria2_Id"), OperadoresFiltros._igual, New TValue(_Subcategoria2))
+                    vSel.Where(New TField("B", "Subcategoria2_Id"), OperadoresFiltros.Igual, New TValue(_Subcategoria2))
                 End If
                 If _Subcategoria3 > 0 Then
-                    vSel.Where(New TField("B", "Subcategoria3_Id"), OperadoresFiltros._igual, New TValue(_Subcategoria3))
+                    vSel.Where(New TField("B", "Subcategoria3_Id"), OperadoresFiltros.Igual, New TValue(_Subcategoria3))
                 End If
                 If _Subcategoria4 > 0 Then
-                    vSel.Where(New TField("B", "Subcategoria4_Id"), OperadoresFiltros._igual, New TValue(_Subcategoria4))
+                    vSel.Where(New TField("B", "Subcategoria4_Id"), OperadoresFiltros.Igual, New TValue(_Subcategoria4))
                 End If
                 If _Casa > 0 Then
-                    vSel.Where(New TField("B", "Casa_Id"), OperadoresFiltros._igual, New TValue(_Casa))
+                    vSel.Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TValue(_Casa))
                 End If
 
                 If vSel.Open Then
@@ -530,10 +530,10 @@ Public Class TArticuloXCompra
                         ' no Actualizar flag is set.
                         vUpd.SetValue("AxC_Fec_Actualizacion", New TValue(Now))
 
-                        vUpd.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(DR("Emp")))
-                        vUpd.Where(New TField("Suc_Id"), OperadoresFiltros._igual, New TValue(DR("Suc")))
-                        vUpd.Where(New TField("Bodega_Id"), OperadoresFiltros._igual, New TValue(DR("Bod")))
-                        vUpd.Where(New TField("Articulo_Id"), OperadoresFiltros._igual, New TValue(DR("Art")))
+                        vUpd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(DR("Emp")))
+                        vUpd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(DR("Suc")))
+                        vUpd.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(DR("Bod")))
+                        vUpd.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(DR("Art")))
                         If Not vUpd.Execute() Then
                             Me._MsgError = vUpd.MSG_Error
                             Return False
@@ -589,10 +589,10 @@ Public Class TArticuloXCompra
 
             Sel.From(New TFrom("Articulo_x_Compra", "A", True))
 
-            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(_Cols.Bodega_Id))
-            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._in, New TConjunto(_Cols.Articulo_Id))
+            Sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sel.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Sel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            Sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Cols.Articulo_Id))
 
             If Sel.Open Then
                 Me._Eof = Sel.RowCount <= 0
@@ -623,9 +623,9 @@ Public Class TArticuloXCompra
             vSelCH.Selected(New TField("A", "Suc_id"))
             vSelCH.From(New TFrom("Sucursal", "A", True))
 
-            vSelCH.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            vSelCH.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
-            vSelCH.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros._igual, New TValue(1))
+            vSelCH.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            vSelCH.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            vSelCH.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
 
             ' A branch flagged Suc_Cedi = 1 is itself a distribution center. If this lookup fails
             ' to open, ModificaCEDI stays False and the branch is treated as an ordinary one.
@@ -634,13 +634,13 @@ Public Class TArticuloXCompra
             End If
 
             Dim vExp1 As New TExpOperation(New TField("A", "AxC_Existencia_Total"),
-                                           OperacionExp._resta,
+                                           OperacionExp.Resta,
                                            New TField("A", "AxC_Rotacion_Maximo"))
 
             Dim vExp2 As New TExpOperation(New TField("A", "AxC_Existencia_Total"),
-                                           OperacionExp._resta,
+                                           OperacionExp.Resta,
                                            New TExpOperation(New TField("A", "AxC_Rotacion_Maximo"),
-                                                             OperacionExp._por,
+                                                             OperacionExp.Mult,
                                                              New TField("A", "AxC_Promedio_Diario")))
 
             ' Excess stock per row, keyed on AxC_Rotacion_Dias: the value 1 pairs with vExp2,
@@ -654,23 +654,23 @@ Public Class TArticuloXCompra
             ' otherwise 0. Example: existence 100, maximum 10, daily average 20 with value 1 gives
             ' -100, reported as 0.
             Dim vExp4 As New TCase(Nothing, New TValue(0), "Exceso_CEDI")
-            vExp4.AddWhen(vExp3, OperadoresFiltros._MayorQ, New TValue(0), vExp3)
+            vExp4.AddWhen(vExp3, OperadoresFiltros.Mayor, New TValue(0), vExp3)
 
-            Dim vJoinB As New TJoin(TTipoJoin._Left_Join, "Articulo", "B", True)
-            vJoinB.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            vJoinB.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TField("B", "Articulo_Id"))
+            Dim vJoinB As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
+            vJoinB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            vJoinB.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim vJoinC As New TJoin(TTipoJoin._Left_Join, "Sucursal_x_Cedi", "C", True)
-            vJoinC.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("C", "Emp_Id"))
-            vJoinC.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TField("C", "Cedi_Id"))
+            Dim vJoinC As New TJoin(TTipoJoin.Left, "Sucursal_x_Cedi", "C", True)
+            vJoinC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            vJoinC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Cedi_Id"))
 
-            Dim vJoinD As New TJoin(TTipoJoin._Left_Join, "Sucursal", "D", True)
-            vJoinD.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("D", "Emp_Id"))
-            vJoinD.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TField("D", "Suc_Id"))
+            Dim vJoinD As New TJoin(TTipoJoin.Left, "Sucursal", "D", True)
+            vJoinD.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            vJoinD.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
-            Dim vJoinE As New TJoin(TTipoJoin._Left_Join, "Parametro_Sucursal", "E", True)
-            vJoinE.Where(New TField("D", "Emp_Id"), OperadoresFiltros._igual, New TField("E", "Emp_Id"))
-            vJoinE.Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual, New TField("E", "Suc_Id"))
+            Dim vJoinE As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "E", True)
+            vJoinE.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            vJoinE.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
 
             Dim vSel As New TQuery(Me._Transaccion.Conexion)
 
@@ -689,20 +689,20 @@ Public Class TArticuloXCompra
             vSel.From(vJoinE)
             vSel.From(vJoinB)
 
-            vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
+            vSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' A distribution center reads its own stock through D. An ordinary branch reads its
             ' center's stock through C.
             If ModificaCEDI Then
-                vSel.Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
+                vSel.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             Else
-                vSel.Where(New TField("C", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
+                vSel.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             End If
             ' Only the warehouse named by the branch parameter Bodega_Facturacion is read. Because
             ' E is filtered in WHERE, a branch without that parameter returns no row even though E
             ' is a left join.
-            vSel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TField("E", "Parametro_Valor"))
-            vSel.Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros._igual, New TValue("Bodega_Facturacion"))
-            vSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+            vSel.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Parametro_Valor"))
+            vSel.Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
+            vSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If vSel.Open Then
                 If vSel.RowCount > 0 Then
@@ -745,8 +745,8 @@ Public Class TArticuloXCompra
             Dim Sel As New TQuery(Me._Transaccion.Conexion)
             Sel.Selected(New TField("A", "Articulo_Id"))
             Sel.From(New TFrom("Articulo_Equivalente", "A", True))
-            Sel.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(pEmp_id))
-            Sel.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros._igual, New TValue(pArt_id))
+            Sel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Sel.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
             If Sel.Open Then
                 If Sel.RowCount > 0 Then
                     ' With several mappings for the same code, the first row returned wins.

@@ -115,7 +115,7 @@ Partial Public Class TArticuloXProveedor
                 ' given.
                 Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             ' Zero in Categoria, Subcategoria or Casa means that filter is not applied.
             If Param.Categoria <> 0 Then
@@ -176,7 +176,7 @@ Partial Public Class TArticuloXProveedor
             If Param.TipoFiltro = TParam.Codigo Then
                 Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Param.Sucursal <> 0 Then
                 Sql.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
@@ -227,7 +227,7 @@ Partial Public Class TArticuloXProveedor
             If Param.TipoFiltro = TParam.Codigo Then
                 Sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Param.Sucursal <> 0 Then
                 Sql.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))

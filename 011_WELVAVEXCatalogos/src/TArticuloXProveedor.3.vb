@@ -51,8 +51,8 @@ Partial Public Class TArticuloXProveedor
                 Q.Table = "Articulo_x_Proveedor"
                 Q.SetValue("Prov_Principal", New TValue(False))
                 Q.SetValue("Prov_Fec_Actualizacion", New TValue(Now))
-                Q.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                Q.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+                Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Q.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                 'Editar Proveedores
                 If Not Q.Execute Then
                     Throw New Exception(Q.MSG_Error)
@@ -74,9 +74,9 @@ Partial Public Class TArticuloXProveedor
             Q1.SetValue("Prov_Bonificacion_Monto", New TValue(_Cols.Monto_Bonificacion))
             Q1.SetValue("Prov_Precio_Maximo", New TValue(_Cols.Precio_Maximo))
             Q1.SetValue("Prov_Fec_Actualizacion", New TValue(Now))
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Q1.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
-            Q1.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q1.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            Q1.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
 
             'Editar Proveedores
             If Not Q1.Execute Then
@@ -138,9 +138,9 @@ Partial Public Class TArticuloXProveedor
             vQms.Selected(New TField("A", "Prov_Id"))
             vQms.Selected(New TField("A", "Bonificacion_Cantidad"))
             vQms.From(New TFrom("Articulo_Bonificacion", "A", True))
-            vQms.Where(New TField("A", "emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_Id))
-            vQms.Where(New TField("A", "Articulo_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Articulo_Id))
-            vQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Prov_id))
+            vQms.Where(New TField("A", "emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            vQms.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Articulo_Id))
+            vQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Prov_id))
 
             If vQms.Open() Then
                 If vQms.RowCount > 0 Then
@@ -155,12 +155,12 @@ Partial Public Class TArticuloXProveedor
                         If Not vResiduo = 0 Then
                             vQmsDelete.Clear()
                             vQmsDelete.Table = "Articulo_Bonificacion"
-                            vQmsDelete.Where(New TField("emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_Id))
-                            vQmsDelete.Where(New TField("Articulo_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Articulo_Id))
-                            vQmsDelete.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Prov_id))
+                            vQmsDelete.Where(New TField("emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                            vQmsDelete.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Articulo_Id))
+                            vQmsDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Prov_id))
                             ' Matching on the quantity deletes every row of this supplier with
                             ' that quantity in one statement.
-                            vQmsDelete.Where(New TField("Bonificacion_Cantidad"), OperadoresFiltros.opIgual, New TValue(vRow("Bonificacion_Cantidad")))
+                            vQmsDelete.Where(New TField("Bonificacion_Cantidad"), OperadoresFiltros.Igual, New TValue(vRow("Bonificacion_Cantidad")))
                             If Not vQmsDelete.Execute Then
                                 Throw New Exception(vQmsDelete.MSG_Error)
                             End If
@@ -189,13 +189,13 @@ Partial Public Class TArticuloXProveedor
         ' 124.8.
         Try
             'Precio de costo total
-            Dim vPC As New TExpOperation(New TExpOperation(New TField("A", "AxPA_Costo"), OperacionExp.opMultiplicar, New TField("A", "AxPA_Impuesto_Especifico")), OperacionExp.opDividir, New TValue(100))
+            Dim vPC As New TExpOperation(New TExpOperation(New TField("A", "AxPA_Costo"), OperacionExp.Mult, New TField("A", "AxPA_Impuesto_Especifico")), OperacionExp.Div, New TValue(100))
             'Precio de costo mas total
-            Dim vCmT As New TExpOperation(New TExpOperation(New TField("A", "AxPA_Costo"), OperacionExp.opMas, vPC), OperacionExp.opMas, New TField("A", "AxPA_Monto_Estiba"))
-            Dim vCtTB As New TExpOperation(vCmT, OperacionExp.opMenos, New TField("A", "AxPA_Bonificacion_Monto"), "Costo")
+            Dim vCmT As New TExpOperation(New TExpOperation(New TField("A", "AxPA_Costo"), OperacionExp.Suma, vPC), OperacionExp.Suma, New TField("A", "AxPA_Monto_Estiba"))
+            Dim vCtTB As New TExpOperation(vCmT, OperacionExp.Resta, New TField("A", "AxPA_Bonificacion_Monto"), "Costo")
             'Precio de venta minimo
-            Dim vPvm As New TExpOperation(New TField("A", "AxPa_Precio_Maximo"), OperacionExp.opDividir, New TValue(100))
-            Dim vCtTBpPvm As New TExpOperation(vCtTB, OperacionExp.opMas, New TExpOperation(vCtTB, OperacionExp.opMultiplicar, vPvm), "Precio")
+            Dim vPvm As New TExpOperation(New TField("A", "AxPa_Precio_Maximo"), OperacionExp.Div, New TValue(100))
+            Dim vCtTBpPvm As New TExpOperation(vCtTB, OperacionExp.Suma, New TExpOperation(vCtTB, OperacionExp.Mult, vPvm), "Precio")
             Dim vQms As New TQuery(_Transaccion.Conexion)
 
             vQms.Selected(vCtTB)
@@ -205,20 +205,20 @@ Partial Public Class TArticuloXProveedor
             vQms.From(New TFrom("Articulo_x_Proveedor_Agencia", "A", True))
             vQms.From(New TFrom("Cliente", "B", True))
             'Proveedor_Agencia_Sucursal
-            vQms.Where(New TField("D", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_Id))
+            vQms.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
             ' Only agencies linked to the client's branch are priced, so an item with no agency
             ' serving that branch returns no rows.
-            vQms.Where(New TField("D", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucCliente_Id))
-            vQms.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-            vQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.opIgual, New TField("D", "Prov_Id"))
-            vQms.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.opIgual, New TField("D", "Agencia_Id"))
+            vQms.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucCliente_Id))
+            vQms.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            vQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TField("D", "Prov_Id"))
+            vQms.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TField("D", "Agencia_Id"))
             'Articulo_X_Proveedor_Agencia
-            vQms.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Articulo_Id))
+            vQms.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Articulo_Id))
             'B Info del Cliente
-            vQms.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+            vQms.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ' No column of Cliente is selected; the join only requires the client to exist in the
             ' company. An unknown client gives the "not located" message.
-            vQms.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.opIgual, New TValue(pCliente_Id))
+            vQms.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente_Id))
 
 
             If vQms.Open() Then
@@ -329,22 +329,22 @@ Partial Public Class TArticuloXProveedor
             ' branch.
             mQms.From(New TFrom("Articulo_X_Sucursal", "S", True))
 
-            mQms.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            mQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.opIgual, New TValue(Param.Proveedor))
-            mQms.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.opIgual, New TValue(Param.Agencia))
-            mQms.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            mQms.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+            mQms.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            mQms.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+            mQms.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
+            mQms.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            mQms.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            mQms.Where(New TField("S", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
-            mQms.Where(New TField("S", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            mQms.Where(New TField("S", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+            mQms.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            mQms.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            mQms.Where(New TField("S", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             If Param.TipoFiltro = TParam.Codigo Then
                 ' A code filter searches for the equivalent item, the same id under which links
                 ' are stored.
-                mQms.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
+                mQms.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                mQms.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+                mQms.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If mQms.Open Then

@@ -125,7 +125,7 @@ Partial Public Class TArticuloXProveedor
       lqryQuery.From(New TFrom("Proveedor", "R", True))
       lqryQuery.Where(New TField("P", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(pEmpId))
       ' pArticulos is passed as one string to build the IN list.
-      lqryQuery.Where(New TField("P", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(pArticulos))
+      lqryQuery.Where(New TField("P", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
       lqryQuery.Where(New TField("P", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("R", "Emp_Id"))
       lqryQuery.Where(New TField("P", "Prov_Id"), OperadoresFiltros.IGUAL, New TField("R", "Prov_Id"))
       ' pProvId is compared with Prov_Extranjero, not with Prov_Id. It selects the kind of

@@ -15,8 +15,8 @@ Partial Public Class TArticuloXProveedor
             Dim locQry As New TQuery(_Transaccion.Conexion)
             locQry.Selected(New TField("Agencia_Id"))
             locQry.From(New TFrom("Proveedor_Agencia", True))
-            locQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-            locQry.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
+            locQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            locQry.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
             If locQry.Open() Then
                 ' Returns True also when the supplier is in no branch; a failed lookup or insert,
                 ' or an exception, makes this function return False.
@@ -161,11 +161,11 @@ Partial Public Class TArticuloXProveedor
                                                     locManUpdate.SetValue("Detalle_Fecha_Inicial", New TValue(locDrD("Inicio")))
                                                     locManUpdate.SetValue("Detalle_Fecha_Final", New TValue(locDrD("Fin")))
                                                     locManUpdate.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
-                                                    locManUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                                    locManUpdate.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
-                                                    locManUpdate.Where(New TField("Agencia_Id"), OperadoresFiltros.Igualdad, New TValue(locDr("Id")))
-                                                    locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
-                                                    locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igualdad, New TValue(locDrD("DefDesc_Id")))
+                                                    locManUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                                    locManUpdate.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                                                    locManUpdate.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(locDr("Id")))
+                                                    locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                                                    locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDrD("DefDesc_Id")))
                                                     If CType(locManUpdate, TModify).Execute() Then
                                                         locManUpdate.Clear()
                                                     Else
@@ -177,11 +177,11 @@ Partial Public Class TArticuloXProveedor
                                                     ' As in the central save, a percentage of zero or
                                                     ' less removes the existing branch row.
                                                     CType(locManDelete, TModify).Table = "Articulo_Prov_Agencia_Descuento"
-                                                    locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                                                    locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
-                                                    locManDelete.Where(New TField("Agencia_Id"), OperadoresFiltros.Igualdad, New TValue(locDr("Id")))
-                                                    locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
-                                                    locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igualdad, New TValue(locDrD("DefDesc_Id")))
+                                                    locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                                                    locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                                                    locManDelete.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(locDr("Id")))
+                                                    locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                                                    locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDrD("DefDesc_Id")))
                                                     If CType(locManDelete, TModify).Execute() Then
                                                         locManDelete.Clear()
                                                     Else
@@ -254,10 +254,10 @@ Partial Public Class TArticuloXProveedor
                             locManUpdate.SetValue("Detalle_Fecha_Inicial", New TValue(locDr("Inicio")))
                             locManUpdate.SetValue("Detalle_Fecha_Final", New TValue(locDr("Fin")))
                             locManUpdate.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
-                            locManUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            locManUpdate.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
-                            locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
-                            locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igualdad, New TValue(locDr("DefDesc_Id")))
+                            locManUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            locManUpdate.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                            locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                            locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDr("DefDesc_Id")))
                             If CType(locManUpdate, TModify).Execute() Then
                                 locManUpdate.Clear()
                             Else
@@ -268,10 +268,10 @@ Partial Public Class TArticuloXProveedor
                             ' Zero or a negative percentage on an existing row deletes it, so zero
                             ' means "no discount" rather than a stored 0%.
                             CType(locManDelete, TModify).Table = "Articulo_Prov_Descuento"
-                            locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-                            locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
-                            locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
-                            locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igualdad, New TValue(locDr("DefDesc_Id")))
+                            locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                            locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                            locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDr("DefDesc_Id")))
                             If CType(locManDelete, TModify).Execute() Then
                                 locManDelete.Clear()
                             Else
@@ -299,11 +299,11 @@ Partial Public Class TArticuloXProveedor
             Dim locQry As New TQuery(_Transaccion.Conexion)
             locQry.Selected(New TField("Detalle_Porcentaje"))
             locQry.From(New TFrom("Articulo_Prov_Agencia_Descuento", True))
-            locQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Emp_Id))
-            locQry.Where(New TField("Prov_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Prov_Id))
-            locQry.Where(New TField("Agencia_Id"), OperadoresFiltros.Igualdad, New TValue(pAgencia_Id))
-            locQry.Where(New TField("Articulo_Id"), OperadoresFiltros.Igualdad, New TValue(_Cols.Articulo_Id))
-            locQry.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igualdad, New TValue(pDefDesc_Id))
+            locQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            locQry.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            locQry.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgencia_Id))
+            locQry.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            locQry.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(pDefDesc_Id))
             '-- Lo abre y verifica si existe almenos uno ------------------
             If locQry.Open() Then
                 If locQry.RowCount > 0 Then

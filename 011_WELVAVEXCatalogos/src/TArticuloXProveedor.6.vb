@@ -27,10 +27,10 @@ Partial Public Class TArticuloXProveedor
 
             _Query.From(New TFrom("Articulo_Prov_Descuento", True))
 
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
-            _Query.Where(New TField("DefDesc_Id"), OperadoresFiltros.opIgual, New TValue(pDefDesc_Id))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            _Query.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(pDefDesc_Id))
             If _Query.Open() Then
                 If _Query.RowCount > 0 Then
                     ' A NULL Detalle_Porcentaje makes CDbl throw, and the Catch turns that into
@@ -67,8 +67,8 @@ Partial Public Class TArticuloXProveedor
                 ' the Articulo_x_Proveedor link. The link row is deleted only after every
                 ' dependent table for that supplier succeeded.
                 _Sql.Table = "Articulo_Bonificacion"
-                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
                 If _Codigo_Hijo <> "" Then
                     'TODOS LOS HIJOS
                     Dim _IN As String = ""
@@ -77,10 +77,10 @@ Partial Public Class TArticuloXProveedor
                     ' together. For example, Articulo_Id "A1" and _Codigo_Hijo "A2" give the set
                     ' 'A1','A2'. With it empty, only the parent row is matched.
                     _IN = "'" & _Cols.Articulo_Id & "','" & _Codigo_Hijo & "'"
-                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIn, New TConjunto(_IN))
+                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(_IN))
                 Else
                     'SOLO EL PADRE
-                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                 End If
 
                 ' Each step runs only when the previous one succeeded. The first failure returns
@@ -92,34 +92,34 @@ Partial Public Class TArticuloXProveedor
                         _Sql.Clear()
                         _Sql.Table = "Articulo_x_Proveedor_Agencia"
 
-                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
                         If _Codigo_Hijo <> "" Then
                             'TODOS LOS HIJOS
                             Dim _IN As String = ""
 
                             _IN = "'" & _Cols.Articulo_Id & "','" & _Codigo_Hijo & "'"
-                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIn, New TConjunto(_IN))
+                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(_IN))
                         Else
                             'SOLO EL PADRE
-                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                         End If
 
                         If _Sql.Execute Then
                             _Sql.Clear()
                             _Sql.Table = "Articulo_x_Proveedor"
 
-                            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
                             If _Codigo_Hijo <> "" Then
                                 'TODOS LOS HIJOS
                                 Dim _IN As String = ""
 
                                 _IN = "'" & _Cols.Articulo_Id & "','" & _Codigo_Hijo & "'"
-                                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIn, New TConjunto(_IN))
+                                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(_IN))
                             Else
                                 'SOLO EL PADRE
-                                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+                                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                             End If
 
                             If _Sql.Execute Then
@@ -169,10 +169,10 @@ Partial Public Class TArticuloXProveedor
             ' Branch-level discounts are removed before supplier-level discounts for the same
             ' Emp_Id, Prov_Id and article.
             _Sql.Table = "Articulo_Prov_Agencia_Descuento"
-            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(pProv_Id))
+            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
             'SOLO EL PADRE
-            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If _Sql.Execute Then
                 '-----------------------------------------------------------------------------
@@ -180,10 +180,10 @@ Partial Public Class TArticuloXProveedor
                 '-----------------------------------------------------------------------------
                 _Sql.Clear()
                 _Sql.Table = "Articulo_Prov_Descuento"
-                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(pProv_Id))
+                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
                 'SOLO EL PADRE
-                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
                 If _Sql.Execute Then
                     _Sql.Clear()
@@ -220,9 +220,9 @@ Partial Public Class TArticuloXProveedor
                 '-----------------------------------------------------------------------------
                 _Sql.Clear()
                 _Sql.Table = "Articulo_Bonificacion"
-                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
                 If _Sql.Execute Then
                     '-----------------------------------------------------------------------------
                     'ELIMINANDO LA ASOCIACION ARTICULO - PROVEEDOR - AGENCIA - DESCUENTO
@@ -234,9 +234,9 @@ Partial Public Class TArticuloXProveedor
                     ' Articulo_x_Proveedor link is removed last.
                     _Sql.Table = "Articulo_Prov_Agencia_Descuento"
 
-                    _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                    _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                    _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
 
                     If _Sql.Execute Then
                         '-----------------------------------------------------------------------------
@@ -244,9 +244,9 @@ Partial Public Class TArticuloXProveedor
                         '-----------------------------------------------------------------------------
                         _Sql.Clear()
                         _Sql.Table = "Articulo_Prov_Descuento"
-                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-                        _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                        _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
                         If Not _Sql.Execute Then
                             Save_Msg(Me, _Sql.MSG_Error, "Eliminar_Articulos_Excluidos")
                             _MsgError = _Sql.MSG_Error
@@ -260,9 +260,9 @@ Partial Public Class TArticuloXProveedor
                         _Sql.Clear()
                         _Sql.Table = "Articulo_x_Proveedor_Agencia"
 
-                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-                        _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                        _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                        _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
 
                         If _Sql.Execute Then
                             '-----------------------------------------------------------------------------
@@ -271,9 +271,9 @@ Partial Public Class TArticuloXProveedor
                             _Sql.Clear()
                             _Sql.Table = "Articulo_x_Proveedor"
 
-                            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Row("Id")))
+                            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            _Sql.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                            _Sql.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Id")))
 
                             If _Sql.Execute Then
                                 _Sql.Clear()
@@ -320,8 +320,8 @@ Partial Public Class TArticuloXProveedor
             _Query.Selected(New TField("A", "Articulo_Id"))
             _Query.From(New TFrom("Articulo_Equivalente", "A", True))
 
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-            _Query.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.opIgual, New TValue(pArt_id))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Query.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then
@@ -335,8 +335,8 @@ Partial Public Class TArticuloXProveedor
                     _Query.Selected(New TField("A", "Articulo_Id"))
                     _Query.From(New TFrom("Dum14", "A", True))
 
-                    _Query.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-                    _Query.Where(New TField("A", "Dum_Id"), OperadoresFiltros.opIgual, New TValue(pArt_id))
+                    _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                    _Query.Where(New TField("A", "Dum_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
 
                     If _Query.Open Then
                         If _Query.RowCount > 0 Then
@@ -372,9 +372,9 @@ Partial Public Class TArticuloXProveedor
 
             _Query.From(New TFrom("Articulo_x_Proveedor", True))
 
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticulo_Id))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             If _Query.Open() Then
                 If _Query.RowCount > 0 Then
                     Return True
@@ -405,10 +405,10 @@ Partial Public Class TArticuloXProveedor
 
             _Query.From(New TFrom("Articulo_x_Proveedor_Agencia", True))
 
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Prov_Id))
-            _Query.Where(New TField("Agencia_Id"), OperadoresFiltros.opIgual, New TValue(pAgencia_Id))
-            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticulo_Id))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Query.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            _Query.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgencia_Id))
+            _Query.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             If _Query.Open() Then
                 If _Query.RowCount > 0 Then

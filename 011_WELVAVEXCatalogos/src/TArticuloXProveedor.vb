@@ -115,9 +115,9 @@ Partial Public Class TArticuloXProveedor
             LInst.SetValue("Prov_Precio_Maximo", New TValue(_Cols.Precio_Maximo))
             ' The update date is stamped on every change, again from this machine's clock.
             LInst.SetValue("Prov_Fec_Actualizacion", New TValue(Now))
-            LInst.Where(New TField("Emp_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Emp_Id))
-            LInst.Where(New TField("Articulo_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Articulo_Id))
-            LInst.Where(New TField("Prov_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Prov_Id))
+            LInst.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            LInst.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            LInst.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
 
             'Ejecutar la sentencia SQL
             If Not LInst.Execute() Then
@@ -152,9 +152,9 @@ Partial Public Class TArticuloXProveedor
             'Agregar los campos 
             LInst.Table = "Articulo_x_Proveedor"
 
-            LInst.Where(New TField("Emp_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Emp_Id))
-            LInst.Where(New TField("Articulo_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Articulo_Id))
-            LInst.Where(New TField("Prov_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Prov_Id))
+            LInst.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            LInst.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            LInst.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
 
             'Ejecutar la sentencia SQL
             If LInst.Execute() Then
@@ -200,9 +200,9 @@ Partial Public Class TArticuloXProveedor
 
             LSel.From(New TFrom("Articulo_x_Proveedor", "A", True))
 
-            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Emp_Id))
-            LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Articulo_Id))
-            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Prov_Id))
+            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
 
             'Ejecutar la sentencia SQL
             If LSel.Open Then
@@ -250,19 +250,19 @@ Partial Public Class TArticuloXProveedor
             LSel.From(New TFrom("Articulo_x_Proveedor", "A", True))
             LSel.From(New TFrom("Articulo_Info", "B", True))
 
-            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Opigual, New TValue(Param.Empresa))
-            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Opigual, New TValue(Param.Proveedor))
+            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
             ' These two conditions join each row to its item info for the same company. An item
             ' missing from Articulo_Info drops out of the result.
-            LSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Opigual, New TField("A", "Emp_Id"))
-            LSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Opigual, New TField("A", "Articulo_Id"))
+            LSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            LSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Valor filters by exact item id after Determina_Equivalente maps the given code.
             ' PalabraClave matches the name with LIKE. Any other filter type lists every item of
             ' the supplier.
             If Param.TipoFiltro = TParam.Valor Then
-                LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Opigual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
+                LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.PalabraClave Then
-                LSel.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.OpLike, New TConjunto(Param.Nombre))
+                LSel.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             'Ejecutar la sentencia SQL
@@ -305,10 +305,10 @@ Partial Public Class TArticuloXProveedor
 
             LSel.From(New TFrom("Articulo_x_Proveedor", "A", True))
 
-            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Emp_Id))
-            LSel.Where(New TField("A", "Prov_Principal"), OperadoresFiltros.Opigual, New TValue(1))
-            LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Opigual, New TValue(_Cols.Articulo_Id))
-            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Opdistinto, New TValue(_Cols.Prov_Id))
+            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            LSel.Where(New TField("A", "Prov_Principal"), OperadoresFiltros.Igual, New TValue(1))
+            LSel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Prov_Id))
 
             'Ejecutar la sentencia SQL
             If LSel.Open Then
@@ -363,14 +363,14 @@ Partial Public Class TArticuloXProveedor
             LSel.From(New TFrom("Articulo_x_Proveedor", "A", True))
             LSel.From(New TFrom("Articulo_Info", "B", True))
 
-            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Opigual, New TValue(Param.Empresa))
-            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Opigual, New TValue(Param.Proveedor))
-            LSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Opigual, New TField("A", "Emp_Id"))
-            LSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Opigual, New TField("A", "Articulo_Id"))
+            LSel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            LSel.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+            LSel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            LSel.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Both OR conditions use the same search text, so a term that matches either the item
             ' id or its name selects the row.
-            LSel.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.OpLike, New TConjunto(Param.Nombre))
-            LSel.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.OpLike, New TConjunto(Param.Nombre))
+            LSel.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+            LSel.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             'Ejecutar la sentencia SQL
             If LSel.Open Then

@@ -90,10 +90,10 @@ Public Class TArticuloXProveedorAgencia
             SQL.SetValue("AxPA_Bonificacion_Monto", New TValue(_Cols.Monto_Bonificacion))
             SQL.SetValue("AxPa_Precio_Maximo", New TValue(_Cols.Precio_Maximo))
             SQL.SetValue("AxPA_Fec_Actualizacion", New TValue(Now))
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
-            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
 
             ' The item row is updated before the discounts, so a discount failure also undoes this
             ' update.
@@ -119,10 +119,10 @@ Public Class TArticuloXProveedorAgencia
         Try
             Dim SQL As New TDelete(_Transaccion.Conexion)
             SQL.Table = "Articulo_x_Proveedor_Agencia"
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
-            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
 
             If SQL.Execute Then
                 Return True
@@ -160,12 +160,12 @@ Public Class TArticuloXProveedorAgencia
             SQL.Selected(New TField("A", "AxPA_Bonificacion_Monto"))
             SQL.Selected(New TField("A", "AxPa_Precio_Maximo"))
             SQL.From(New TFrom("Articulo_x_Proveedor_Agencia", "A", True))
-            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
             ' An Agencia_Id of -1 or lower drops the branch filter. Several rows can then match,
             ' and only the first is loaded into Col.
-            If _Cols.Agencia_Id > -1 Then SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
+            If _Cols.Agencia_Id > -1 Then SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
 
             If SQL.Open Then
                 If SQL.RowCount > 0 Then
@@ -205,19 +205,19 @@ Public Class TArticuloXProveedorAgencia
             SQL.Selected(New TField("A", "AxPA_Factor_Empaque", "Factor"))
             SQL.From(New TFrom("Articulo_x_Proveedor_Agencia", "A", True))
             SQL.From(New TFrom("Articulo_Info", "B", True))
-            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Equal, New TValue(Param.Proveedor))
-            SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Equal, New TValue(Param.Agencia))
-            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Equal, New TField("A", "Articulo_Id"))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+            SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
+            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             If Param.TipoFiltro = TParam.Key Then
                 ' The code is mapped to its main item first, so an equivalent code finds the
                 ' record stored under the main item.
-                SQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Equal, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
+                SQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Determina_Equivalente(Param.Empresa, Param.Articulo)))
             ElseIf Param.TipoFiltro = TParam.Description Then
                 ' Param.Nombre is used as a set, so several names can be matched at once.
-                SQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.In, New TConjunto(Param.Nombre))
+                SQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
             If SQL.Open Then
@@ -255,15 +255,15 @@ Public Class TArticuloXProveedorAgencia
             SQL.Selected(New TField("A", "AxPA_Factor_Empaque", "Factor"))
             SQL.From(New TFrom("Articulo_x_Proveedor_Agencia", "A", True))
             SQL.From(New TFrom("Articulo_Info", "B", True))
-            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Equal, New TValue(Param.Proveedor))
-            SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Equal, New TValue(Param.Agencia))
-            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
-            SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Equal, New TField("A", "Articulo_Id"))
+            SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+            SQL.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
+            SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' The same Param.Nombre set is tested against both the item id and the item name. A
             ' row matching either one is returned.
-            SQL.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(Param.Nombre))
-            SQL.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.In, New TConjunto(Param.Nombre))
+            SQL.WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
+            SQL.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
 
             If SQL.Open Then
                 Result = (From A In (SQL.Data.Rows).Cast(Of Object)
@@ -358,11 +358,11 @@ Public Class TArticuloXProveedorAgencia
                             .SetValue("Detalle_Porcentaje", New TValue(DR.Item("Porcentaje")))
                             .SetValue("Detalle_Fecha_Inicial", New TValue(DR.Item("Inicio")))
                             .SetValue("Detalle_Fecha_Final", New TValue(DR.Item("Fin")))
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
-                            .Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
-                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-                            .Where(New TField("DefDesc_Id"), OperadoresFiltros.Equal, New TValue(DR.Item("DefDesc_Id")))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                            .Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
+                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                            .Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(DR.Item("DefDesc_Id")))
 
                             If Not .Execute Then
                                 _MsgError = .MSG_Error
@@ -374,11 +374,11 @@ Public Class TArticuloXProveedorAgencia
                     Else
                         With pDel
                             .Table = "Articulo_Prov_Agencia_Descuento"
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
-                            .Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
-                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-                            .Where(New TField("DefDesc_Id"), OperadoresFiltros.Equal, New TValue(DR.Item("DefDesc_Id")))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                            .Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
+                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                            .Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(DR.Item("DefDesc_Id")))
 
                             If Not .Execute Then
                                 _MsgError = .MSG_Error
@@ -406,11 +406,11 @@ Public Class TArticuloXProveedorAgencia
             Dim SQL As New TQuery(_Transaccion.Conexion)
             SQL.Selected(New TField("Detalle_Porcentaje"))
             SQL.From(New TFrom("Articulo_Prov_Agencia_Descuento", True))
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Prov_Id))
-            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Agencia_Id))
-            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Articulo_Id))
-            SQL.Where(New TField("DefDesc_Id"), OperadoresFiltros.Equal, New TValue(pDefDesc_Id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SQL.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+            SQL.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
+            SQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+            SQL.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(pDefDesc_Id))
 
             If SQL.Open Then
                 If SQL.RowCount > 0 Then
@@ -439,8 +439,8 @@ Public Class TArticuloXProveedorAgencia
             Dim SQL As New TQuery(_Transaccion.Conexion)
             SQL.Selected(New TField("A", "Articulo_Id"))
             SQL.From(New TFrom("Articulo_Equivalente", "A", True))
-            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(pEmp_id))
-            SQL.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Equal, New TValue(pArt_id))
+            SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            SQL.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
 
             If SQL.Open() Then
                 If SQL.RowCount > 0 Then
@@ -450,8 +450,8 @@ Public Class TArticuloXProveedorAgencia
                     SQL.Clear()
                     SQL.Selected(New TField("A", "Articulo_Id"))
                     SQL.From(New TFrom("Dum14", "A", True))
-                    SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(pEmp_id))
-                    SQL.Where(New TField("A", "Dum_Id"), OperadoresFiltros.Equal, New TValue(pArt_id))
+                    SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                    SQL.Where(New TField("A", "Dum_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
                     If SQL.Open Then
                         If SQL.RowCount > 0 Then
                             Return SQL.Data.Rows(0).Item("Articulo_Id")

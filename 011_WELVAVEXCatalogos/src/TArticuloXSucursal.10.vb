@@ -117,7 +117,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
             With _Upd
                 .Table = _TablaTemp_Art
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TValue(" debe indicar el artículo."), " "), " "))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.IsNull, New TValue("NULL"))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -221,7 +221,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString(New TField("Linea")), New TConcat(New TValue(" el costo del artículo "), New TConcat(New TField("Articulo_Id"), New TValue(" esta vacío."), " "), " "), " "), " "))
                 .From(New TFrom(_TablaTemp_Art, "A", True))
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField("A", "Costo"), OperadoresFiltros.IsNull, New TValue("NULL"))
+                .Where(New TField("A", "Costo"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -248,7 +248,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .From(New TFrom(_TablaTemp_Art, "A", True))
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                 ' The comparison is <= 0, so negative costs are rejected as well as zero.
-                .Where(New TField("A", "Costo"), OperadoresFiltros.Menor_Igual, New TValue(0))
+                .Where(New TField("A", "Costo"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -261,7 +261,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .Selected(New TField("A", "Articulo_Id", "Articulo"))
                 .Selected(New TField("A", "MsgError", "Descripcion_Error"))
                 .From(New TFrom(_TablaTemp_Art, "A", True))
-                .Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
                 ' Any capture error stops here. The jump to Finalizar skips the branch and
                 ' catalog checks, drops the tables and still returns True.
                 If .Open Then
@@ -352,7 +352,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .From(New TFrom(_TablaTemp_Art, "A", True))
                 .From(_Join8)
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.IsNull, New TValue("NULL"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -376,7 +376,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .From(New TFrom(_TablaTemp_Art, "A", True))
                 .From(_Join1x)
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField("B", "Articulo_Codigo_Padre"), OperadoresFiltros.Distinto, New TValue(""))
+                .Where(New TField("B", "Articulo_Codigo_Padre"), OperadoresFiltros.Diferente, New TValue(""))
                 .Where(New TField("B", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -410,7 +410,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .From(New TFrom(_TablaTemp_Art, "A", True))
                 .From(_Join1x)
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField("B", "Articulo_Codigo_Hijo"), OperadoresFiltros.Distinto, New TValue(""))
+                .Where(New TField("B", "Articulo_Codigo_Hijo"), OperadoresFiltros.Diferente, New TValue(""))
                 .Where(New TField("B", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -437,7 +437,7 @@ Partial Public Class TArticuloXSucursal : Inherits WELVAVEX.AccesoTablas.TManage
                 .Selected(New TField("A", "Articulo_Id", "Articulo"))
                 .Selected(New TField("A", "MsgError", "Descripcion_Error"))
                 .From(New TFrom(_TablaTemp_Art, "A", True))
-                .Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
                 If .Open Then
                     If .RowCount > 0 Then
                         _Qry.Data.TableName = "ErroresInconsistencias"

@@ -14,19 +14,19 @@ Partial Public Class TArticuloXSucursal
 
         Try
             'Tabla temporal que va guardar los productos de la sucursal
-            Dim _Join_suc As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaSuc, "B", True)
+            Dim _Join_suc As TJoin = New TJoin(TTipoJoin.Inner, pTablaSuc, "B", True)
             With _Join_suc
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             End With
             '
-            Dim _Join_art_Axb As TJoin = New TJoin(TTipoJoin.LeftJoin, pTabla, "C", True)
+            Dim _Join_art_Axb As TJoin = New TJoin(TTipoJoin.Left, pTabla, "C", True)
             With _Join_art_Axb
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
             '
-            Dim _Join_art_Axb_Padre As TJoin = New TJoin(TTipoJoin.LeftJoin, pTabla, "C", True)
+            Dim _Join_art_Axb_Padre As TJoin = New TJoin(TTipoJoin.Left, pTabla, "C", True)
             With _Join_art_Axb_Padre
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Codigo_Hijo"))
@@ -72,31 +72,31 @@ Partial Public Class TArticuloXSucursal
             End With
 
             'Campos comunes en las 2 consultas
-            Dim _Join_Articulo_2 As TJoin = New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim _Join_Articulo_2 As TJoin = New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             With _Join_Articulo_2
                 .Where(New TField("TAAC", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("TAAC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
             '
-            Dim _Join_Articulo_Hijo As TJoin = New TJoin(TTipoJoin.LeftJoin, "Articulo", "F", True)
+            Dim _Join_Articulo_Hijo As TJoin = New TJoin(TTipoJoin.Left, "Articulo", "F", True)
             With _Join_Articulo_Hijo
                 .Where(New TField("TAAC", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
                 .Where(New TField("TAAC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("F", "Articulo_Id"))
             End With
             '
-            Dim _Join_Articulo_Codigo_Hijo As TJoin = New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim _Join_Articulo_Codigo_Hijo As TJoin = New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             With _Join_Articulo_Codigo_Hijo
                 .Where(New TField("TAAC", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("TAAC", "Articulo_Codigo_Hijo"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
             '
-            Dim _Join_Articulo_x_sucursal As TJoin = New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "AxS", True)
+            Dim _Join_Articulo_x_sucursal As TJoin = New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "AxS", True)
             With _Join_Articulo_x_sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
             End With
             '
-            Dim _Join_Axb As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaAxB, "E", True)
+            Dim _Join_Axb As TJoin = New TJoin(TTipoJoin.Inner, pTablaAxB, "E", True)
             With _Join_Axb
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))

@@ -26,26 +26,26 @@ Partial Public Class TArticuloXSucursal
         Try
             If _Empresa > 0 And Not String.IsNullOrEmpty(_Sucursales) Then
                 '______________________________________________________________________________________________________
-                Dim J As New TJoin(TTipoJoin.Left_Join, "Sucursal", "B", True)
+                Dim J As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
                 With J
                     .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                     .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
                 End With
                 '______________________________________________________________________________________________________
-                Dim J2 As New TJoin(TTipoJoin.Left_Join, "SubCategoria_Articulo", "B1", True)
+                Dim J2 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "B1", True)
                 With J2
                     .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                     .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
                 End With
                 '______________________________________________________________________________________________________
-                Dim J3 As New TJoin(TTipoJoin.Left_Join, "SubCategoria2_Articulo", "C1", True)
+                Dim J3 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "C1", True)
                 With J3
                     .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                     .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
                     .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
                 End With
                 '______________________________________________________________________________________________________
-                Dim J4 As New TJoin(TTipoJoin.Left_Join, "SubCategoria3_Articulo", "D1", True)
+                Dim J4 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "D1", True)
                 With J4
                     .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
                     .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
@@ -53,7 +53,7 @@ Partial Public Class TArticuloXSucursal
                     .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
                 End With
                 '______________________________________________________________________________________________________
-                Dim J5 As New TJoin(TTipoJoin.Left_Join, "SubCategoria4_Articulo", "E1", True)
+                Dim J5 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "E1", True)
                 With J5
                     .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
                     .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
@@ -62,7 +62,7 @@ Partial Public Class TArticuloXSucursal
                     .Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
                 End With
                 '______________________________________________________________________________________________________
-                Dim J6 As New TJoin(TTipoJoin.Left_Join, "Articulo_X_Sucursal", "A", True)
+                Dim J6 As New TJoin(TTipoJoin.Left, "Articulo_X_Sucursal", "A", True)
                 With J6
                     .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                     .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
@@ -76,7 +76,7 @@ Partial Public Class TArticuloXSucursal
 
                 End With
                 '______________________________________________________________________________________________________
-                Dim J7 As New TJoin(TTipoJoin.Left_Join, "Articulo", "C", True)
+                Dim J7 As New TJoin(TTipoJoin.Left, "Articulo", "C", True)
                 With J7
                     ' Articulo is joined to the deepest configured level only. That level
                     ' carries all ancestor IDs, so the shallower levels need no join with C.
@@ -108,7 +108,7 @@ Partial Public Class TArticuloXSucursal
                     ' non-matching item leaves C null, so A finds no match and the A.Emp_Id
                     ' filter removes the row.
                     If Not String.IsNullOrEmpty(_Casas) Then
-                        .Where(New TField("C", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Casas))
+                        .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Casas))
                     End If
                 End With
                 '******************************************************************************************************
@@ -123,7 +123,7 @@ Partial Public Class TArticuloXSucursal
                         .Selected(New TField("P", "Articulo_Id"))
                         .From(New TFrom("Articulo_x_Proveedor", "P", True))
                         .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Empresa))
-                        .Where(New TField("P", "Prov_Id"), OperadoresFiltros.In, New TConjunto(_Proveedores))
+                        .Where(New TField("P", "Prov_Id"), OperadoresFiltros.En, New TConjunto(_Proveedores))
                     End With
                 End If
                 '******************************************************************************************************
@@ -199,17 +199,17 @@ Partial Public Class TArticuloXSucursal
 
                     If Not String.IsNullOrEmpty(_Proveedores) Then
                         ' Supplier subquery over Articulo_x_Proveedor for the same company.
-                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, Nothing, Q_Proveedores)
+                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, Nothing, Q_Proveedores)
                     End If
 
                     If Not String.IsNullOrEmpty(_Sucursales) Then
-                        .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Sucursales))
+                        .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Sucursales))
                     Else
-                        .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor_Que, New TValue(0))
+                        .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
                     End If
 
                     If Not String.IsNullOrEmpty(_Articulos) Then
-                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Articulos))
+                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Articulos))
                     Else
                         ' With no item list, only rows with an empty Articulo_Id are excluded.
                         .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
@@ -219,13 +219,13 @@ Partial Public Class TArticuloXSucursal
                         ' Categorias que acepta el reporte (en forma de arreglo)
                         Select Case TSU.SubNivelesCategoria
                             Case EnumSubCategoria.Hasta_SC4
-                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.In, New TConjunto(_Categorias))
+                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Categorias))
                             Case EnumSubCategoria.Hasta_SC3
-                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.In, New TConjunto(_Categorias))
+                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Categorias))
                             Case EnumSubCategoria.Hasta_SC2
-                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.In, New TConjunto(_Categorias))
+                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Categorias))
                             Case EnumSubCategoria.Hasta_SC1
-                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.In, New TConjunto(_Categorias))
+                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Categorias))
                         End Select
                     End If
                 End With

@@ -18,14 +18,14 @@ Partial Public Class TArticuloXSucursal
             ' this transaction.
             Me._Transaccion.BeginTransaction()
 
-            Dim _Join_Impuesto As New TJoin(TTipoJoin.LeftOuterJoin, "Impuesto_Sucursal", "ISU", True)
+            Dim _Join_Impuesto As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "ISU", True)
             With _Join_Impuesto
                 .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("ISU", "Emp_Id"))
                 .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("ISU", "Suc_Id"))
                 .Where(New TField("ISU", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
-            Dim _Join_Imp_Art As New TJoin(TTipoJoin.LeftOuterJoin, "Impuesto_Articulo", "IA", True)
+            Dim _Join_Imp_Art As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "IA", True)
             With _Join_Imp_Art
                 .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("IA", "Emp_Id"))
                 .Where(New TField("TMP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("IA", "Articulo_Id"))
@@ -46,7 +46,7 @@ Partial Public Class TArticuloXSucursal
                 .From(_Join_Imp_Art)
             End With
 
-            Dim _Join_Temp As New TJoin(TTipoJoin.LeftOuterJoin, _Q_Temp_Estructura_Porc_Imp, "IMP")
+            Dim _Join_Temp As New TJoin(TTipoJoin.Left, _Q_Temp_Estructura_Porc_Imp, "IMP")
             With _Join_Temp
                 .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("IMP", "Emp_Id"))
                 .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("IMP", "Suc_Id"))
@@ -68,24 +68,24 @@ Partial Public Class TArticuloXSucursal
             ' Strips tax from the entered amount, rounded to 4 decimals. Example: Valor1 121 with
             ' 21% gives 121 / 1.21 = 100.0000. A zero Valor keeps Precio1_Ant, so 0 means "leave
             ' unchanged", never "set to zero". The same rule applies to prices 2 to 6.
-            _Case_Precio1.AddWhen(New TField("TMP", "Valor1"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor1 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio1.AddWhen(New TField("TMP", "Valor1"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor1 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
             Dim _Case_Precio2 As New TCase(New TField, New TField("TMP", "Precio2_Ant"))
-            _Case_Precio2.AddWhen(New TField("TMP", "Valor2"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor2 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio2.AddWhen(New TField("TMP", "Valor2"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor2 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
             Dim _Case_Precio3 As New TCase(New TField, New TField("TMP", "Precio3_Ant"))
-            _Case_Precio3.AddWhen(New TField("TMP", "Valor3"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor3 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio3.AddWhen(New TField("TMP", "Valor3"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor3 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
             Dim _Case_Precio4 As New TCase(New TField, New TField("TMP", "Precio4_Ant"))
-            _Case_Precio4.AddWhen(New TField("TMP", "Valor4"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor4 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio4.AddWhen(New TField("TMP", "Valor4"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor4 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
             Dim _Case_Precio5 As New TCase(New TField, New TField("TMP", "Precio5_Ant"))
-            _Case_Precio5.AddWhen(New TField("TMP", "Valor5"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor5 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio5.AddWhen(New TField("TMP", "Valor5"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor5 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
             Dim _Case_Precio6 As New TCase(New TField, New TField("TMP", "Precio6_Ant"))
-            _Case_Precio6.AddWhen(New TField("TMP", "Valor6"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((TMP.Valor6 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
+            _Case_Precio6.AddWhen(New TField("TMP", "Valor6"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((TMP.Valor6 / (1 + (TMP.Porc_Impuesto / 100))), 4)"))
 
-            Dim _Join_Imp_Art_2 As New TJoin(TTipoJoin.LeftOuterJoin, pTablaTemporal, "TMP", True)
+            Dim _Join_Imp_Art_2 As New TJoin(TTipoJoin.Left, pTablaTemporal, "TMP", True)
             With _Join_Imp_Art_2
                 .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMP", "Emp_Id"))
                 .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("TMP", "Suc_Id"))
@@ -119,23 +119,23 @@ Partial Public Class TArticuloXSucursal
             ' 21, cost 50 gives 82.6446 / 50 = 1.6529, so the margin is 65.2893. A zero cost keeps
             ' Margen1_Ant, which avoids dividing by zero.
             Dim _Case_Margen1 As New TCase(New TField, New TField("TMP", "Margen1_Ant"))
-            _Case_Margen1.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio1 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen1.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio1 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
             Dim _Case_Margen2 As New TCase(New TField, New TField("TMP", "Margen2_Ant"))
-            _Case_Margen2.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio2 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen2.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio2 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
             Dim _Case_Margen3 As New TCase(New TField, New TField("TMP", "Margen3_Ant"))
-            _Case_Margen3.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio3 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen3.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio3 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
             Dim _Case_Margen4 As New TCase(New TField, New TField("TMP", "Margen4_Ant"))
-            _Case_Margen4.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio4 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen4.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio4 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
             Dim _Case_Margen5 As New TCase(New TField, New TField("TMP", "Margen5_Ant"))
-            _Case_Margen5.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio5 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen5.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio5 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
 
             Dim _Case_Margen6 As New TCase(New TField, New TField("TMP", "Margen6_Ant"))
-            _Case_Margen6.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Distinto, New TValue(0), New TField("", "Round((((AxS.AxS_Precio6 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
+            _Case_Margen6.AddWhen(New TField("AxS", "AxS_Costo_Actual"), OperadoresFiltros.Diferente, New TValue(0), New TField("", "Round((((AxS.AxS_Precio6 / (1 + (TMP.Porc_Impuesto / 100))) / AXS.AxS_Costo_Actual) - 1) * 100, 4)"))
 
             ' This must run after the price update, because the margin expressions read the
             ' AxS_Precio columns it has just written.
@@ -166,17 +166,17 @@ Partial Public Class TArticuloXSucursal
                 .AddWhen(New TValue(0), New TValue(1))
             End With
 
-            Dim _Join_Articulo As New TJoin(TTipoJoin.LeftOuterJoin, pTablaTemporal, "TMP", True)
+            Dim _Join_Articulo As New TJoin(TTipoJoin.Left, pTablaTemporal, "TMP", True)
             With _Join_Articulo
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMP", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
             End With
-            Dim _Join_Articulo_Hijos As New TJoin(TTipoJoin.LeftOuterJoin, "Articulo", "AH", True)
+            Dim _Join_Articulo_Hijos As New TJoin(TTipoJoin.Left, "Articulo", "AH", True)
             With _Join_Articulo_Hijos
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AH", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Codigo_Hijo"), OperadoresFiltros.Igual, New TField("AH", "Articulo_Id"))
             End With
-            Dim _Join_AXS As New TJoin(TTipoJoin.LeftOuterJoin, "Articulo_x_Sucursal", "AxS", True)
+            Dim _Join_AXS As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "AxS", True)
             With _Join_AXS
                 .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
                 .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxS", "Suc_Id"))
@@ -197,12 +197,12 @@ Partial Public Class TArticuloXSucursal
                 .Selected(New TField("AxS", "AxS_Margen4"))
                 .Selected(New TField("AxS", "AxS_Margen5"))
                 .Selected(New TField("AxS", "AxS_Margen6"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio1"), OperacionExp.Division, _Case_Factor, "Precio1"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio2"), OperacionExp.Division, _Case_Factor, "Precio2"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio3"), OperacionExp.Division, _Case_Factor, "Precio3"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio4"), OperacionExp.Division, _Case_Factor, "Precio4"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio5"), OperacionExp.Division, _Case_Factor, "Precio5"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio6"), OperacionExp.Division, _Case_Factor, "Precio6"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio1"), OperacionExp.Div, _Case_Factor, "Precio1"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio2"), OperacionExp.Div, _Case_Factor, "Precio2"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio3"), OperacionExp.Div, _Case_Factor, "Precio3"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio4"), OperacionExp.Div, _Case_Factor, "Precio4"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio5"), OperacionExp.Div, _Case_Factor, "Precio5"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio6"), OperacionExp.Div, _Case_Factor, "Precio6"))
 
                 .From(New TFrom("Articulo", "A", True))
                 .From(_Join_Articulo)
@@ -213,7 +213,7 @@ Partial Public Class TArticuloXSucursal
                 .Where(New TField("AH", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
-            Dim _Join_TempAux As New TJoin(TTipoJoin.LeftOuterJoin, _Q_Pre_Art_Hijos, "TMPAux")
+            Dim _Join_TempAux As New TJoin(TTipoJoin.Left, _Q_Pre_Art_Hijos, "TMPAux")
             With _Join_TempAux
                 .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMPAux", "Emp_Id"))
                 .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("TMPAux", "Suc_Id"))

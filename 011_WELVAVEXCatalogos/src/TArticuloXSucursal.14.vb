@@ -57,12 +57,12 @@ Partial Public Class TArticuloXSucursal
             End With
 
             ' Agregar a la consulta para el calculo del margen.
-            Dim oExpM1 As New TExpOperation(New TField("AXS", "AxS_Precio1"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
-            Dim oExpM2 As New TExpOperation(New TField("AXS", "AxS_Precio2"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
-            Dim oExpM3 As New TExpOperation(New TField("AXS", "AxS_Precio3"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
-            Dim oExpM4 As New TExpOperation(New TField("AXS", "AxS_Precio4"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
-            Dim oExpM5 As New TExpOperation(New TField("AXS", "AxS_Precio5"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
-            Dim oExpM6 As New TExpOperation(New TField("AXS", "AxS_Precio6"), OperacionExp.Division, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM1 As New TExpOperation(New TField("AXS", "AxS_Precio1"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM2 As New TExpOperation(New TField("AXS", "AxS_Precio2"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM3 As New TExpOperation(New TField("AXS", "AxS_Precio3"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM4 As New TExpOperation(New TField("AXS", "AxS_Precio4"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM5 As New TExpOperation(New TField("AXS", "AxS_Precio5"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
+            Dim oExpM6 As New TExpOperation(New TField("AXS", "AxS_Precio6"), OperacionExp.Div, New TField("", "NULLIF(AXS.AxS_Costo_Actual, 0)"))
 
             Dim oExp1 As New TExpOperation(oExpM1, OperacionExp.Resta, New TValue(1))
             Dim oExp2 As New TExpOperation(oExpM2, OperacionExp.Resta, New TValue(1))
@@ -71,12 +71,12 @@ Partial Public Class TArticuloXSucursal
             Dim oExp5 As New TExpOperation(oExpM5, OperacionExp.Resta, New TValue(1))
             Dim oExp6 As New TExpOperation(oExpM6, OperacionExp.Resta, New TValue(1))
 
-            Dim oOp1 As New TExpOperation(New TRound(oExp1, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
-            Dim oOp2 As New TExpOperation(New TRound(oExp2, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
-            Dim oOp3 As New TExpOperation(New TRound(oExp3, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
-            Dim oOp4 As New TExpOperation(New TRound(oExp4, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
-            Dim oOp5 As New TExpOperation(New TRound(oExp5, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
-            Dim oOp6 As New TExpOperation(New TRound(oExp6, 4, 0), OperacionExp.Multiplicacion, New TValue(100))
+            Dim oOp1 As New TExpOperation(New TRound(oExp1, 4, 0), OperacionExp.Mult, New TValue(100))
+            Dim oOp2 As New TExpOperation(New TRound(oExp2, 4, 0), OperacionExp.Mult, New TValue(100))
+            Dim oOp3 As New TExpOperation(New TRound(oExp3, 4, 0), OperacionExp.Mult, New TValue(100))
+            Dim oOp4 As New TExpOperation(New TRound(oExp4, 4, 0), OperacionExp.Mult, New TValue(100))
+            Dim oOp5 As New TExpOperation(New TRound(oExp5, 4, 0), OperacionExp.Mult, New TValue(100))
+            Dim oOp6 As New TExpOperation(New TRound(oExp6, 4, 0), OperacionExp.Mult, New TValue(100))
 
             Dim oUpdateMargen As New TUpdate(_Transaccion.Conexion)
             With oUpdateMargen

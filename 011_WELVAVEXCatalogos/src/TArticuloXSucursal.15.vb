@@ -64,7 +64,7 @@ Partial Public Class TArticuloXSucursal
 
             ' Only branch rows whose Emp_Id, Suc_Id and Articulo_Id appear in the temporary
             ' table are touched. Both updates reuse this join.
-            Dim Joins_Base As New TJoin(TTipoJoin.INNER_JOIN, pTablaTemporal, "TMP", True)
+            Dim Joins_Base As New TJoin(TTipoJoin.Inner, pTablaTemporal, "TMP", True)
             Joins_Base.Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMP", "Emp_Id"))
             Joins_Base.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("TMP", "Suc_Id"))
             Joins_Base.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
@@ -145,13 +145,13 @@ Partial Public Class TArticuloXSucursal
                 .AddWhen(New TValue(0), New TValue(1))
             End With
 
-            Dim Joins_Articulo As New TJoin(TTipoJoin.INNER_JOIN, pTablaTemporal, "TMP", True)
+            Dim Joins_Articulo As New TJoin(TTipoJoin.Inner, pTablaTemporal, "TMP", True)
             With Joins_Articulo
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMP", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
             End With
 
-            Dim Joins_ArticulosHijos As New TJoin(TTipoJoin.INNER_JOIN, "Articulo", "AH", True)
+            Dim Joins_ArticulosHijos As New TJoin(TTipoJoin.Inner, "Articulo", "AH", True)
             With Joins_ArticulosHijos
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AH", "Emp_Id"))
                 ' The child is found through the parent's Articulo_Codigo_Hijo, so each parent
@@ -161,7 +161,7 @@ Partial Public Class TArticuloXSucursal
 
             ' This is the parent's branch row, read after both updates above, so it carries
             ' the new margins and prices.
-            Dim Joins_ArticulosXSucursal As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_x_Sucursal", "AxS", True)
+            Dim Joins_ArticulosXSucursal As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AxS", True)
             With Joins_ArticulosXSucursal
                 .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
                 .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxS", "Suc_Id"))
@@ -183,12 +183,12 @@ Partial Public Class TArticuloXSucursal
                 .Selected(New TField("AxS", "AxS_Margen4"))
                 .Selected(New TField("AxS", "AxS_Margen5"))
                 .Selected(New TField("AxS", "AxS_Margen6"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio1"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio1"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio2"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio2"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio3"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio3"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio4"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio4"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio5"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio5"))
-                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio6"), OperacionExp.Multiplicacion, case_Factor_Unitario, "Precio6"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio1"), OperacionExp.Mult, case_Factor_Unitario, "Precio1"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio2"), OperacionExp.Mult, case_Factor_Unitario, "Precio2"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio3"), OperacionExp.Mult, case_Factor_Unitario, "Precio3"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio4"), OperacionExp.Mult, case_Factor_Unitario, "Precio4"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio5"), OperacionExp.Mult, case_Factor_Unitario, "Precio5"))
+                .Selected(New TExpOperation(New TField("AxS", "AxS_Precio6"), OperacionExp.Mult, case_Factor_Unitario, "Precio6"))
                 .From(New TFrom("Articulo", "A", True))
                 .From(Joins_Articulo)
                 .From(Joins_ArticulosHijos)
@@ -198,7 +198,7 @@ Partial Public Class TArticuloXSucursal
                 .Where(New TField("AH", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
-            Dim join2 As New TJoin(TTipoJoin.INNER_JOIN, Qry, "TMPAux")
+            Dim join2 As New TJoin(TTipoJoin.Inner, Qry, "TMPAux")
             join2.Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("TMPAux", "Emp_Id"))
             join2.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("TMPAux", "Suc_Id"))
             ' The child's row in the same company and branch as the parent is updated. A child

@@ -22,13 +22,13 @@ Partial Public Class TArticuloXSucursal
             SqlPrincipal.From(New TFrom("Articulo_x_Sucursal", "A", True))
             SqlPrincipal.From(New TFrom("Articulo", "B", True))
 
-            SqlPrincipal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
+            SqlPrincipal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             ' Filtering both tables by company keeps the join to articles of the same company.
-            SqlPrincipal.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-            SqlPrincipal.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+            SqlPrincipal.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            SqlPrincipal.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' Only articles marked with 1 for online sale are listed.
-            SqlPrincipal.Where(New TField("B", "Articulo_Venta_Ecommerce"), OperadoresFiltros.opIgual, New TValue(1))
+            SqlPrincipal.Where(New TField("B", "Articulo_Venta_Ecommerce"), OperadoresFiltros.Igual, New TValue(1))
 
             If SqlPrincipal.Open Then
                 ' With zero rows the empty list created above is returned.

@@ -21,17 +21,17 @@ Partial Public Class TArticuloXSucursal
     ''' </summary>
     Private Function Lista_Autogestion(ByVal pSugeridos As Boolean) As List(Of TRegArticuloFactAuto)
         Try
-            Dim join As New TJoin(TTipoJoin._left, "Impuesto_Articulo", "C", True)
-            join.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("C", "Emp_Id"))
-            join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TField("C", "Articulo_Id"))
-            Dim join2 As New TJoin(TTipoJoin._left, "Impuesto_Sucursal", "D", True)
-            join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros._igual, New TField("D", "Emp_Id"))
-            join2.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros._igual, New TField("D", "Impuesto_Id"))
-            join2.Where(New TField("D", "Suc_id"), OperadoresFiltros._igual, New TField("B", "Suc_id"))
-            Dim join3 As New TJoin(TTipoJoin._left, "Articulo_Imagenes", "E", True)
-            join3.Where(New TField("E", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            join3.Where(New TField("E", "Articulo_id"), OperadoresFiltros._igual, New TField("B", "Articulo_id"))
-            join3.Where(New TField("E", "Imagen_Principal"), OperadoresFiltros._igual, New TValue(1))
+            Dim join As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "C", True)
+            join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
+            Dim join2 As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "D", True)
+            join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            join2.Where(New TField("C", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("D", "Impuesto_Id"))
+            join2.Where(New TField("D", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
+            Dim join3 As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "E", True)
+            join3.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            join3.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            join3.Where(New TField("E", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
             Dim sql As New TQuery(_Transaccion.Conexion)
             sql.Selected(New TField("A", "Articulo_Id"))
@@ -45,19 +45,19 @@ Partial Public Class TArticuloXSucursal
             sql.From(join)
             sql.From(join2)
             sql.From(join3)
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TField("B", "Articulo_id"))
-            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TValue(_Cols.Suc_Id))
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            sql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             If pSugeridos Then
                 sql.From(New TFrom("Articulo_Sugerido", "S", True))
-                sql.Where(New TField("S", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-                sql.Where(New TField("S", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
-                sql.Where(New TField("S", "Sustituto_Id"), OperadoresFiltros._igual, New TField("B", "Articulo_Id"))
+                sql.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                sql.Where(New TField("S", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                sql.Where(New TField("S", "Sustituto_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             Else
-                sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TValue(_Cols.Articulo_Id))
+                sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             End If
-            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden._asc)
+            sql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If sql.Open Then
                 Return (From DR As DataRow In sql.Data.Rows
                         Select New TRegArticuloFactAuto With {.Articulo_Id = DR("Articulo_Id"),

@@ -240,11 +240,11 @@ Partial Public Class TArticuloXSucursal
     Public Function Detalle_Articulo_Hablador() As Boolean
         'Detalle completo sin hacer uso de los demás campos.
         Try
-            Dim _JoinPeso As New TJoin(TTipoJoin.InnerJoin, "Unidad", "P", True)
+            Dim _JoinPeso As New TJoin(TTipoJoin.Inner, "Unidad", "P", True)
             _JoinPeso.Where(New TField("P", "Emp_Id"), , New TField("A", "Emp_Id"))
             _JoinPeso.Where(New TField("P", "Unidad_Id"), , New TField("A", "Unidad_Id_Peso"))
 
-            Dim _JoinVolumen As New TJoin(TTipoJoin.InnerJoin, "Unidad", "V", True)
+            Dim _JoinVolumen As New TJoin(TTipoJoin.Inner, "Unidad", "V", True)
             _JoinVolumen.Where(New TField("V", "Emp_Id"), , New TField("A", "Emp_Id"))
             _JoinVolumen.Where(New TField("V", "Unidad_Id"), , New TField("A", "Unidad_Id_Volumen"))
 

@@ -21,7 +21,7 @@ Partial Public Class TArticuloXSucursal
             AuxQry.From(New TFrom("Articulo_Equivalente", "A", True))
 
             AuxQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            AuxQry.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Alguno_de, New TConjunto(pArticulos))
+            AuxQry.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
 
             If AuxQry.Open Then
                 For Each AuxDr In AuxQry.Data.Rows

@@ -24,20 +24,20 @@ Partial Public Class TArticuloXSucursal
 
             ' The sub-level joins chain off each other (C1 to B1, D1 to C1, E1 to D1), so they
             ' must reach the From list in this order and only up to SubNivelesCategoria.
-            Dim JoinSub2 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria_Articulo", "B1", True)
+            Dim JoinSub2 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "B1", True)
             With JoinSub2
                 .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
             End With
 
-            Dim JoinSub3 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria2_Articulo", "C1", True)
+            Dim JoinSub3 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "C1", True)
             With JoinSub3
                 .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
                 .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End With
 
-            Dim JoinSub4 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria3_Articulo", "D1", True)
+            Dim JoinSub4 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "D1", True)
             With JoinSub4
                 .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
                 .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
@@ -45,7 +45,7 @@ Partial Public Class TArticuloXSucursal
                 .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
             End With
 
-            Dim JoinSub5 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria4_Articulo", "E1", True)
+            Dim JoinSub5 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "SubCategoria4_Articulo", "E1", True)
             With JoinSub5
                 .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
                 .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
@@ -54,7 +54,7 @@ Partial Public Class TArticuloXSucursal
                 .Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
             End With
 
-            Dim JoinArticulo As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "Articulo", "A", True)
+            Dim JoinArticulo As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Articulo", "A", True)
             With JoinArticulo
                 ' Each case ties Articulo to the deepest category level in use, so this must match
                 ' the sub-level joins added to the From list below. With a value outside 2 to 5,
@@ -85,16 +85,16 @@ Partial Public Class TArticuloXSucursal
                 End Select
             End With
 
-            Dim JoinProveedor As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "Articulo_x_Proveedor", "B", True)
+            Dim JoinProveedor As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor", "B", True)
             With JoinProveedor
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             End With
 
             If Param.Casas <> "Todas" Then
-                JoinArticulo.Where(New TField("A", "Casa_Id"), OperadoresFiltros.In_, New TConjunto(Param.Casas))
+                JoinArticulo.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
             If Param.Articulos <> "Todos" Then
-                JoinArticulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In_, New TConjuntoString(Param.Articulos))
+                JoinArticulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
             End If
             If Param.Categorias <> "Todas" Then
                 ' Categories are matched on the Consecutivo of the deepest configured level. With
@@ -102,13 +102,13 @@ Partial Public Class TArticuloXSucursal
                 ' qualifies.
                 Select Case ParamGen.SubNivelesCategoria
                     Case 5
-                        JoinArticulo.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.In_, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 4
-                        JoinArticulo.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.In_, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 3
-                        JoinArticulo.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.In_, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 2
-                        JoinArticulo.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.In_, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                 End Select
 
             End If
@@ -141,19 +141,19 @@ Partial Public Class TArticuloXSucursal
                 cmd.From(JoinArticulo)
 
                 cmd.Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                cmd.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(pSucursales))
+                cmd.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.En, New TConjunto(pSucursales))
 
                 ' The product list is applied to AXS as well as to A. AXS is always tied to A by
                 ' Articulo_Id.
                 If Param.Articulos <> "Todos" Then
-                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.In_, New TConjuntoString(Param.Articulos))
+                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 End If
                 cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Else
-                Dim JoinProv As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "Articulo_X_Proveedor", "C", True)
+                Dim JoinProv As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "Articulo_X_Proveedor", "C", True)
                 With JoinProv
-                    .Where(New TField("C", "Prov_Id"), OperadoresFiltros.In_, New TConjunto(Param.Proveedores))
+                    .Where(New TField("C", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
                     .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                     .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 End With
@@ -182,10 +182,10 @@ Partial Public Class TArticuloXSucursal
                 cmd.From(JoinProv)
 
                 cmd.Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                cmd.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(pSucursales))
+                cmd.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.En, New TConjunto(pSucursales))
 
                 If Param.Articulos <> "Todos" Then
-                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.In_, New TConjuntoString(Param.Articulos))
+                    cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 End If
                 cmd.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End If
@@ -225,20 +225,20 @@ Partial Public Class TArticuloXSucursal
             ' Price 1 times (1 + summed branch tax percent / Cien_Porciento). For example, a price
             ' of 100 with taxes of 13 and 2 gives 100 * (1 + 15 / 100.000000001), about 115. With
             ' no tax rows, ISNULL makes the sum 0 and the price stays 100.
-            Dim PrecioTotal As New TExpOperation(New TField("A", "AXS_Precio1"), OperacionExp.Multiplicacion, _
+            Dim PrecioTotal As New TExpOperation(New TField("A", "AXS_Precio1"), OperacionExp.Mult, _
                         New TExpOperation(New TValue(1), OperacionExp.Suma, _
-                        New TExpOperation(New TIsNull(New TSum(New TField("D", "Impuesto_Porcentaje")), New TValue(0)), OperacionExp.Division, _
+                        New TExpOperation(New TIsNull(New TSum(New TField("D", "Impuesto_Porcentaje")), New TValue(0)), OperacionExp.Div, _
                         New TValue(Cien_Porciento))), "Precio_Total")
 
             ' Left joins keep branches whose product has no tax. Their tax columns come back null,
             ' and ISNULL in PrecioTotal turns that into 0.
-            Dim JoinImpArticulo As New TJoin(TTipoJoin.LEFT_JOIN, "Impuesto_Articulo", "C", True)
+            Dim JoinImpArticulo As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "C", True)
             With JoinImpArticulo
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
-            Dim JoinImpuestoSuc As New TJoin(TTipoJoin.LEFT_JOIN, "Impuesto_Sucursal", "D", True)
+            Dim JoinImpuestoSuc As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "D", True)
             With JoinImpuestoSuc
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))

@@ -147,11 +147,11 @@ Partial Public Class TArticuloXSucursal
 
             pQy.From(New TFrom("Articulo_x_Sucursal", "A", True))
 
-            pQy.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.filIn, New TConjunto(pArticulos_Ids))
-            pQy.Where(New TField("A", "AxS_Precio_Fijo"), OperadoresFiltros.filMayor, New TValue(0))
+            pQy.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos_Ids))
+            pQy.Where(New TField("A", "AxS_Precio_Fijo"), OperadoresFiltros.Mayor, New TValue(0))
 
-            pQy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(Me._Cols.Emp_Id))
-            pQy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(Me._Cols.Suc_Id))
+            pQy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            pQy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
 
             If pQy.Open Then
                 If pQy.RowCount > 0 Then
@@ -308,33 +308,33 @@ Partial Public Class TArticuloXSucursal
         Qy.From(New TFrom("Nivel3", "D", True))
         Qy.From(New TFrom("Sucursal", "E", True))
 
-        Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(Param.Empresa))
+        Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-        Qy.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filIgual, New TField("A", "Emp_Id"))
-        Qy.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.filDiferente, New TValue(0))
+        Qy.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qy.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
-        Qy.Where(New TField("C", "Emp_Id"), OperadoresFiltros.filIgual, New TField("B", "Emp_Id"))
-        Qy.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.filIgual, New TField("B", "Nivel1_Id"))
-        Qy.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.filDiferente, New TValue(0))
+        Qy.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        Qy.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+        Qy.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
-        Qy.Where(New TField("D", "Emp_Id"), OperadoresFiltros.filIgual, New TField("C", "Emp_Id"))
-        Qy.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.filIgual, New TField("C", "Nivel1_Id"))
-        Qy.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.filIgual, New TField("C", "Nivel2_Id"))
-        Qy.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.filDiferente, New TValue(0))
+        Qy.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+        Qy.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+        Qy.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
+        Qy.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
-        Qy.Where(New TField("E", "Emp_Id"), OperadoresFiltros.filIgual, New TField("D", "Emp_Id"))
-        Qy.Where(New TField("E", "Suc_Id"), OperadoresFiltros.filDiferente, New TValue(0))
+        Qy.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+        Qy.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
         ' Only branches whose Suc_CEDI value differs from Param.EsCedi are kept.
-        Qy.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.filDiferente, New TValue(Param.EsCedi))
-        Qy.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel1_Id"))
-        Qy.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel2_Id"))
-        Qy.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.filIgual, New TField("D", "Nivel3_Id"))
+        Qy.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.Diferente, New TValue(Param.EsCedi))
+        Qy.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+        Qy.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+        Qy.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
-        Qy.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Asc)
-        Qy.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Asc)
-        Qy.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Asc)
-        Qy.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Asc)
-        Qy.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Asc)
+        Qy.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+        Qy.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+        Qy.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+        Qy.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+        Qy.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
         If Qy.Open Then
             ' _Eof is set before Clear so callers can tell an empty result from a failed query,

@@ -135,7 +135,7 @@ Partial Public Class TArticuloXSucursal
             With Query
                 ' Strips the chain prefix from the supplier id. For example, Prov_Id 30000045 with
                 ' Cadena_Id 3 gives 45.
-                .Selected(New TExpOperation(New TField("P", "Prov_Id"), OperacionExp.Resta, New TExpOperation(New TField("R", "Cadena_Id"), OperacionExp.Multiplicacion, New TValue(10000000)), "CodProv"))
+                .Selected(New TExpOperation(New TField("P", "Prov_Id"), OperacionExp.Resta, New TExpOperation(New TField("R", "Cadena_Id"), OperacionExp.Mult, New TValue(10000000)), "CodProv"))
                 .From(New TFrom("Articulo_x_Proveedor", "P", True))
                 .From(New TFrom("Proveedor", "R", True))
                 .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
@@ -224,16 +224,16 @@ Partial Public Class TArticuloXSucursal
 
         ' Adds up every sales tax that applies to the item at the branch. For example, price 200
         ' with taxes 16 and 3 gives about 38 tax and 238 total.
-        Dim expImpuesto As New TExpOperation(New TField("A", "AxS_Precio" & pPrecio.ToString()), OperacionExp.Multiplicacion, New TExpOperation(New TIsNull(New TSum(New TField("D", "Impuesto_Porcentaje")), New TValue(0)), OperacionExp.Division, New TValue(Cien_Porciento)), "Impuesto")
+        Dim expImpuesto As New TExpOperation(New TField("A", "AxS_Precio" & pPrecio.ToString()), OperacionExp.Mult, New TExpOperation(New TIsNull(New TSum(New TField("D", "Impuesto_Porcentaje")), New TValue(0)), OperacionExp.Div, New TValue(Cien_Porciento)), "Impuesto")
         Dim expPrecioTotal As New TExpOperation(New TField("A", "AxS_Precio" & pPrecio.ToString()), OperacionExp.Suma, expImpuesto, "Precio_Total")
 
         ' These are inner joins, so a branch with no sales-tax rows for the item drops out
         ' entirely. The IsNull below only covers a null sum.
-        Dim joinImpArticulo As New TJoin(TTipoJoin.Inner_Join, "Impuesto_Articulo", "C", True)
+        Dim joinImpArticulo As New TJoin(TTipoJoin.Inner, "Impuesto_Articulo", "C", True)
         joinImpArticulo.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         joinImpArticulo.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-        Dim joinImpSucursal As New TJoin(TTipoJoin.Inner_Join, "Impuesto_Sucursal", "D", True)
+        Dim joinImpSucursal As New TJoin(TTipoJoin.Inner, "Impuesto_Sucursal", "D", True)
         joinImpSucursal.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         joinImpSucursal.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
         joinImpSucursal.Where(New TField("D", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("C", "Impuesto_Id"))

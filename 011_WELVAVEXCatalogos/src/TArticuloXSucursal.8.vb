@@ -46,9 +46,9 @@ Partial Public Class TArticuloXSucursal
                             .Clear()
                             .Selected(New TAsterisco)
                             .From(New TFrom("Articulo_x_Sucursal", "A"))
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(M.Col.Codigo_Hijo))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(M.Col.Codigo_Hijo))
 
                         End With
 
@@ -152,9 +152,9 @@ Partial Public Class TArticuloXSucursal
                     ' The update time is stamped from the local clock at execution.
                     .SetValue("AxS_Fec_Actualizacion", New TValue(Now))
                     ' All three keys restrict the update to this item at this company and branch.
-                    .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
-                    .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
+                    .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
                     If (.Execute) Then
                         Return True
@@ -219,11 +219,11 @@ Partial Public Class TArticuloXSucursal
                             .SetValue("AxS_Limite_Desc", New TValue(_Cols.LimiteDesc))
                             .SetValue("AxS_Fec_Actualizacion", New TValue(Now))
                             .SetValue("AxS_Activo_Venta", New TValue(_Cols.Activo_Venta))
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                             ' The target is the child's row, keyed by Codigo_Hijo, not the
                             ' parent's Articulo_Id.
-                            .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(M.Col.Codigo_Hijo))
-                            .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(M.Col.Codigo_Hijo))
+                            .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
                             If Not .Execute Then
                                 Save_Msg(Me, .MSG_Error, "Actualizar_Precio_Margen_Hijo")
@@ -283,11 +283,11 @@ Partial Public Class TArticuloXSucursal
                             .SetValue("AxS_Limite_Desc", New TValue(_Cols.LimiteDesc))
                             .SetValue("AxS_Fec_Actualizacion", New TValue(Now))
                             .SetValue("AxS_Activo_Venta", New TValue(_Cols.Activo_Venta))
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                             ' The child code from the row selects the child's record at this
                             ' company and branch.
-                            .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pDr("Articulo_Codigo_Hijo")))
-                            .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                            .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pDr("Articulo_Codigo_Hijo")))
+                            .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
                             If Not .Execute Then
                                 Save_Msg(Me, .MSG_Error, "Actualizar_Precio_Margen_Hijo")

@@ -286,24 +286,24 @@ Public Class TArticuloXTemporada
                     .Where(New TField("AxT", "Articulo_Id"), , New TValue(_Cols.Articulo_Id))
                     ' The season being linked is left out, so Modify on an existing link is not
                     ' counted as overlapping itself.
-                    .Where(New TField("AxT", "Temporada_Id"), OperadoresFiltros.esDiferente, New TValue(_Cols.Temporada_Id))
+                    .Where(New TField("AxT", "Temporada_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Temporada_Id))
 
                     ' These four pairs test each end of this season against the other season's
                     ' range, and each end of the other season against this one's. That catches
                     ' partial overlap and full containment. Example in day numbers: this season
                     ' runs 10–50 and another runs 20–30. Neither end of 10–50 lies inside 20–30,
                     ' but the other season's start, 20, lies inside 10–50.
-                    .WhereOR(New TWhere(New TValue(Tmp.Col.Inicia), OperadoresFiltros.esMayorIgual, New TField("T", "Temporada_Inicia")), _
-                    New TWhere(New TValue(Tmp.Col.Inicia), OperadoresFiltros.esMenorIgual, New TField("T", "Temporada_Finaliza")), True)
+                    .WhereOR(New TWhere(New TValue(Tmp.Col.Inicia), OperadoresFiltros.MayorOIgual, New TField("T", "Temporada_Inicia")), _
+                    New TWhere(New TValue(Tmp.Col.Inicia), OperadoresFiltros.MenorOIgual, New TField("T", "Temporada_Finaliza")), True)
 
-                    .WhereOR(New TWhere(New TValue(Tmp.Col.Finaliza), OperadoresFiltros.esMayorIgual, New TField("T", "Temporada_Inicia")), _
-                    New TWhere(New TValue(Tmp.Col.Finaliza), OperadoresFiltros.esMenorIgual, New TField("T", "Temporada_Finaliza")), False)
+                    .WhereOR(New TWhere(New TValue(Tmp.Col.Finaliza), OperadoresFiltros.MayorOIgual, New TField("T", "Temporada_Inicia")), _
+                    New TWhere(New TValue(Tmp.Col.Finaliza), OperadoresFiltros.MenorOIgual, New TField("T", "Temporada_Finaliza")), False)
 
-                    .WhereOR(New TWhere(New TField("T", "Temporada_Inicia"), OperadoresFiltros.esMayorIgual, New TValue(Tmp.Col.Inicia)), _
-                    New TWhere(New TField("T", "Temporada_Inicia"), OperadoresFiltros.esMenorIgual, New TValue(Tmp.Col.Finaliza)), False)
+                    .WhereOR(New TWhere(New TField("T", "Temporada_Inicia"), OperadoresFiltros.MayorOIgual, New TValue(Tmp.Col.Inicia)), _
+                    New TWhere(New TField("T", "Temporada_Inicia"), OperadoresFiltros.MenorOIgual, New TValue(Tmp.Col.Finaliza)), False)
 
-                    .WhereOR(New TWhere(New TField("T", "Temporada_Finaliza"), OperadoresFiltros.esMayorIgual, New TValue(Tmp.Col.Inicia)), _
-                    New TWhere(New TField("T", "Temporada_Finaliza"), OperadoresFiltros.esMenorIgual, New TValue(Tmp.Col.Finaliza)), False)
+                    .WhereOR(New TWhere(New TField("T", "Temporada_Finaliza"), OperadoresFiltros.MayorOIgual, New TValue(Tmp.Col.Inicia)), _
+                    New TWhere(New TField("T", "Temporada_Finaliza"), OperadoresFiltros.MenorOIgual, New TValue(Tmp.Col.Finaliza)), False)
 
 
                     .OrdenBy("T", "Temporada_Descripcion", TipoOrden.Ascendente)

@@ -121,7 +121,7 @@ Public Class TAseguradora
             Query.SetValue("Aseguradora_Descuento_Articulo", New TValue(_Cols.Descuento_Articulo))
             Query.SetValue("Aseguradora_Descuento_Nota", New TValue(_Cols.Descuento_Nota))
             Query.SetValue("Aseguradora_Imprime_Copago", New TValue(_Cols.Imprime_Copago))
-            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Query.Execute Then
 
                 ' Turning the flag on later creates the manual policy only if number "0" is not
@@ -153,8 +153,8 @@ Public Class TAseguradora
 
             Dim Query As New TDelete(_Transaccion.Conexion)
             Query.Table = "Aseguradora"
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Query.Execute Then
                 Return True
             Else
@@ -203,7 +203,7 @@ Public Class TAseguradora
             Query.Selected(New TField("A", "Aseguradora_Imprime_Copago"))
 
             Query.From(New TFrom("Aseguradora", "A", True))
-            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If Query.Open Then
 
@@ -254,11 +254,11 @@ Public Class TAseguradora
             Query.Selected(New TField("A", "Aseguradora_Imprime_Ticket", "Aseguradora_Imprime_Ticket"))
 
             Query.From(New TFrom("Aseguradora", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Aseguradora_Nombre"), OperadoresFiltros._Semejante, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Aseguradora_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Campo_Id Then
-                Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Query.OrdenBy(New TField("A", "Aseguradora_Nombre"), TipoOrden.Ascendente)
             If Query.Open Then
@@ -304,19 +304,19 @@ Public Class TAseguradora
             Query.Selected(New TField("A", "Aseguradora_Imprime_Ticket", "Aseguradora_Imprime_Ticket"))
 
             Query.From(New TFrom("Aseguradora", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Aseguradora_Nombre"), OperadoresFiltros._Semejante, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Aseguradora_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Campo_Id Then
-                Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.NombreConID Then
                 ' Matches the text made from the Id followed by the name. For example, Id 12 with
                 ' name "Salud" is matched as "12Salud", so the user can search by code or name in
                 ' one field. Only active insurers are returned.
-                Query.Where(New TField("convert(varchar,A.Aseguradora_Id) + A.Aseguradora_Nombre"), OperadoresFiltros._Semejante, New TConjunto(Param.Nombre))
-                Query.Where(New TField("A", "Aseguradora_Activa"), OperadoresFiltros._Igual, New TValue(True))
+                Query.Where(New TField("convert(varchar,A.Aseguradora_Id) + A.Aseguradora_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Aseguradora_Activa"), OperadoresFiltros.Igual, New TValue(True))
             ElseIf Param.TipoFiltro = TParam.Activas Then
-                Query.Where(New TField("A", "Aseguradora_Activa"), OperadoresFiltros._Igual, New TValue(True))
+                Query.Where(New TField("A", "Aseguradora_Activa"), OperadoresFiltros.Igual, New TValue(True))
             End If
             Query.OrdenBy(New TField("A", "Aseguradora_Nombre"), TipoOrden.Ascendente)
             If Query.Open Then

@@ -141,7 +141,7 @@ Public Class TAseguradoraArticulo
             ' With TParam.Nombre the match is LIKE on Articulo_Id using Param.Articulo. Any
             ' other filter type returns every row.
             If Param.TipoFiltro = TParam.Nombre Then
-                Consult.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(Param.Articulo))
+                Consult.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 Consult.Where(New TField("A", "Aseguradora_Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -181,7 +181,7 @@ Public Class TAseguradoraArticulo
             ' Always restricted to the insurer in Param.Id, whatever the filter type.
             Consult.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TConjunto(Param.Id))
             If Param.TipoFiltro = TParam.Nombre Then
-                Consult.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consult.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 ' In this mode Param.Nombre carries the record id, not Param.Id.
                 Consult.Where(New TField("A", "Aseguradora_Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))

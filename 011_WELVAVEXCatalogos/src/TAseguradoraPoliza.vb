@@ -261,12 +261,12 @@ Public Class TAseguradoraPoliza
             _Query.From(New TFrom("Aseguradora_Poliza", "A", True))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                _Query.Where(New TField("A", "Poliza_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Poliza_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 _Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            _Query.OrdenBy(New TField("A", "Poliza_Nombre"), TipoOrden.Ascedente)
+            _Query.OrdenBy(New TField("A", "Poliza_Nombre"), TipoOrden.Ascendente)
 
             If _Query.Open() Then
 
@@ -329,17 +329,17 @@ Public Class TAseguradoraPoliza
             _Query.From(New TFrom("Aseguradora_Poliza", "A", True))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                _Query.Where(New TField("A", "Poliza_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Poliza_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 _Query.Where(New TField("A", "Aseguradora_Poliza_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Filtro25 Then
                 _Query.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Consecutivo))
-                _Query.Where(New TField("A.Poliza_Nombre + Poliza_Numero"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A.Poliza_Nombre + Poliza_Numero"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 _Query.Where(New TField("A", "Poliza_Activa"), OperadoresFiltros.Igual, New TValue(True))
 
             End If
 
-            _Query.OrdenBy(New TField("A", "Poliza_Nombre"), TipoOrden.Ascedente)
+            _Query.OrdenBy(New TField("A", "Poliza_Nombre"), TipoOrden.Ascendente)
 
             If _Query.Open() Then
                 Result = (From A In _Query.Data.Rows

@@ -171,7 +171,7 @@ Public Class TAseguradoraPolizaAfiliado
             Table.Selected(New TField("A", "Afiliado_Activo"))
             Table.From(New TFrom("Aseguradora_Poliza_Afiliado", "A", True))
             If Param.TipoFiltro = TParam.Nombre Then
-                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Table.Where(New TField("A", "Aseguradora_Poliza_Afiliado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -219,15 +219,15 @@ Public Class TAseguradoraPolizaAfiliado
             Table.From(New TFrom("Aseguradora_Poliza_Afiliado", "A", True))
             Table.Where(New TField("A", "Aseguradora_Poliza_Id"), OperadoresFiltros.Igual, New TValue(Param.Consecutivo))
             If Param.TipoFiltro = TParam.Nombre Then
-                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Table.Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Semejante, New TConjunto(Param.Identificacion))
+                Table.Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Parecido, New TConjunto(Param.Identificacion))
             ElseIf Param.TipoFiltro = TParam.NumeroCertificado Then
                 ' One search text in Param.Nombre is matched against name and certificate joined
                 ' together. For example, name "ANA" and certificate "123" are compared as
                 ' "ANA123". With SQL Server defaults, a NULL in either column makes the joined
                 ' value NULL, so that row never matches.
-                Table.Where(New TField("A.Afiliado_Nombre + Afiliado_Numero_Certificado"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Table.Where(New TField("A.Afiliado_Nombre + Afiliado_Numero_Certificado"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Table.OrdenBy(New TField("A", "Afiliado_Nombre"))
             If Table.Open Then
@@ -275,9 +275,9 @@ Public Class TAseguradoraPolizaAfiliado
             Table.From(New TFrom("Aseguradora_Poliza_Afiliado", "A", True))
             Table.Where(New TField("A", "Aseguradora_Poliza_Id"), OperadoresFiltros.Igual, New TValue(Param.Consecutivo))
             If Param.TipoFiltro = TParam.Nombre Then
-                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Table.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Table.Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Semejante, New TConjunto(Param.Identificacion))
+                Table.Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Parecido, New TConjunto(Param.Identificacion))
             ElseIf Param.TipoFiltro = TParam.NumeroCertificado Then
                 Table.Where(New TField("A.Afiliado_Numero_Certificado"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
@@ -324,7 +324,7 @@ Public Class TAseguradoraPolizaAfiliado
 
             ' Active rows sort first. So an active holder is picked before an inactive one, and
             ' the fallback row is also an active one if any exists.
-            Table.OrdenBy(New TField("A", "Afiliado_Activo"), TipoOrden.Desc)
+            Table.OrdenBy(New TField("A", "Afiliado_Activo"), TipoOrden.Descendente)
             If Table.Open Then
                 If Table.RowCount > 0 Then
                     _Eof = False

@@ -185,7 +185,7 @@ Public Class TAseguradoraXCadena
             ' resets it.
             Sql.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseg_Id))
 
-            Sql.OrdenBy(New TField("A", "Aseguradora_x_Cadena_Id"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Aseguradora_x_Cadena_Id"), TipoOrden.Ascendente)
 
             ' An empty result still returns True. _Eof is what tells the caller that no rows
             ' were found.
@@ -231,7 +231,7 @@ Public Class TAseguradoraXCadena
 
             Sql.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-            Sql.OrdenBy(New TField("A", "Aseguradora_x_Cadena_Id"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Aseguradora_x_Cadena_Id"), TipoOrden.Ascendente)
 
             If Sql.Open Then
                 oListaReg = (From A In Sql.Data.Rows Select New WELVAVEX.AccesoTablas.TRegAseguradoraXCadena With _

@@ -74,7 +74,7 @@ Public Class TAseguradoraXCadenaAdmSeguro
             Dim _SqlDelete As New TDelete(_Transaccion.Conexion)
 
             _SqlDelete.Table = "Aseguradora_x_Cadena_AdmSeguro"
-            _SqlDelete.Where(New TField("Aseguradora_x_Cadena_AdmSeguro_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Id))
+            _SqlDelete.Where(New TField("Aseguradora_x_Cadena_AdmSeguro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If _SqlDelete.Execute Then
                 Return True
             Else
@@ -106,7 +106,7 @@ Public Class TAseguradoraXCadenaAdmSeguro
             _SqlQuery.Selected(New TField("A", "Comision"))
 
             _SqlQuery.From(New TFrom("Aseguradora_x_Cadena_AdmSeguro", "A"))
-            _SqlQuery.Where(New TField("Aseguradora_x_Cadena_AdmSeguro_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Id))
+            _SqlQuery.Where(New TField("Aseguradora_x_Cadena_AdmSeguro_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Id))
 
             If _SqlQuery.Open Then
                 If _SqlQuery.RowCount > 0 Then
@@ -149,7 +149,7 @@ Public Class TAseguradoraXCadenaAdmSeguro
             _SqlQuery.Selected(New TField("A", "Usuario_Id", "Usuario_Id"))
             _SqlQuery.Selected(New TField("A", "Cliente_Id", "Cliente_Id"))
             _SqlQuery.From(New TFrom("Aseguradora_x_Cadena_AdmSeguro", "A"))
-            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Aseg_Id))
+            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseg_Id))
 
             _SqlQuery.OrdenBy(New TField("A", "Aseguradora_x_Cadena_AdmSeguro_Id"))
 
@@ -188,7 +188,7 @@ Public Class TAseguradoraXCadenaAdmSeguro
             _SqlQuery.Selected(New TField("A", "Comision"))
             _SqlQuery.From(New TFrom("Aseguradora_x_Cadena_AdmSeguro", "A"))
             ' Unlike List, this filters on Param.Id rather than Col.Aseg_Id.
-            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             _SqlQuery.OrdenBy(New TField("A", "Aseguradora_x_Cadena_AdmSeguro_Id"))
 
             If _SqlQuery.Open Then
@@ -222,9 +222,9 @@ Public Class TAseguradoraXCadenaAdmSeguro
 
             _SqlQuery.Selected(New TField("A", "Aseguradora_x_Cadena_AdmSeguro_Id"))
             _SqlQuery.From(New TFrom("Aseguradora_x_Cadena_AdmSeguro", "A"))
-            _SqlQuery.Where(New TField("Cadena_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Cadena_Id))
-            _SqlQuery.Where(New TField("Cliente_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Cliente_Id))
-            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Aseg_Id))
+            _SqlQuery.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Cadena_Id))
+            _SqlQuery.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Cliente_Id))
+            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Aseg_Id))
 
             If _SqlQuery.Open Then
                 If _SqlQuery.RowCount > 0 Then
@@ -259,8 +259,8 @@ Public Class TAseguradoraXCadenaAdmSeguro
             _SqlQuery.Selected(New TField("A", "Comision"))
 
             _SqlQuery.From(New TFrom("Aseguradora_x_Cadena_AdmSeguro", "A"))
-            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Aseg_Id))
-            _SqlQuery.Where(New TField("Cadena_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cadena_Id))
+            _SqlQuery.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseg_Id))
+            _SqlQuery.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
 
             If _SqlQuery.Open Then
                 If _SqlQuery.RowCount > 0 Then

@@ -90,10 +90,10 @@ Public Class TAsiento_Definicion1
 
             ' The row is matched on the four key columns. None of them is in the SET list, so
             ' Modify cannot change a row's key.
-            UpD.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            UpD.Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            UpD.Where(New TField("Asiento_Tipo"), OperadoresFiltros.opIgual, New TValue(_Cols.Tipo))
-            UpD.Where(New TField("Asiento_Cuenta_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Asiento_Cuenta_id))
+            UpD.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            UpD.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            UpD.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            UpD.Where(New TField("Asiento_Cuenta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Cuenta_id))
             If UpD.Execute Then
                 Return True
             Else
@@ -113,10 +113,10 @@ Public Class TAsiento_Definicion1
             Del.Table = "CON_Asiento_Definicion"
 
             ' Deletes by the same four-column key that Modify uses.
-            Del.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Del.Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Del.Where(New TField("Asiento_Tipo"), OperadoresFiltros.opIgual, New TValue(_Cols.Tipo))
-            Del.Where(New TField("Asiento_Cuenta_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Asiento_Cuenta_id))
+            Del.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Del.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Del.Where(New TField("Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            Del.Where(New TField("Asiento_Cuenta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Cuenta_id))
 
             If Del.Execute Then
                 Return True
@@ -151,10 +151,10 @@ Public Class TAsiento_Definicion1
             SL.Selected(New TField("A", "Asiento_Fecha_Modifica")) 'CON_Asiento_Definicion
             SL.From(New TFrom("CON_Asiento_Definicion", "A", True))
 
-            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            SL.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.opIgual, New TValue(_Cols.Tipo))
-            SL.Where(New TField("A", "Asiento_Cuenta_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Asiento_Cuenta_id))
+            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            SL.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            SL.Where(New TField("A", "Asiento_Cuenta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Asiento_Cuenta_id))
 
             If SL.Open Then
                 ' An empty result counts as a failure here. The method sets "No hay datos" and
@@ -203,8 +203,8 @@ Public Class TAsiento_Definicion1
             SL.Selected(New TField("A", "Asiento_Fecha_Modifica")) 'CON_Asiento_Definicion
             SL.From(New TFrom("CON_Asiento_Definicion", "A", True))
 
-            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
+            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
 
 
             If SL.Open Then
@@ -276,9 +276,9 @@ Public Class TAsiento_Definicion1
             SL.Selected(New TField("A", "Asiento_Fecha_Modifica")) 'CON_Asiento_Definicion
             SL.From(New TFrom("CON_Asiento_Definicion", "A", True))
 
-            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            SL.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.opIgual, New TValue(_Cols.Tipo))
+            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            SL.Where(New TField("A", "Asiento_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
             If SL.Open Then
                 If SL.RowCount > 0 Then
                     _Eof = False
@@ -348,8 +348,8 @@ Public Class TAsiento_Definicion1
 
             SL.From(New TFrom("CON_Asiento_Definicion", "A", True))
 
-            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(pSuc_ID))
+            SL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            SL.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_ID))
 
             If SL.Open Then
                 If SL.RowCount > 0 Then

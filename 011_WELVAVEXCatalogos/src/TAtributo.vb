@@ -190,7 +190,7 @@ Public Class TAtributo
       ' Only the filter chosen by TipoFiltro is added. Any other value lists every attribute of
       ' the company.
       If Param.TipoFiltro = TParam.Nombre Then
-        ListK.Where(New TField("A", "Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+        ListK.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       ElseIf Param.TipoFiltro = TParam.Id Then
         ListK.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       End If
@@ -238,7 +238,7 @@ Public Class TAtributo
 
 
       If Param.TipoFiltro = TParam.Nombre Then
-        ListK.Where(New TField("A", "Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+        ListK.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       ElseIf Param.TipoFiltro = TParam.Id Then
         ListK.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       End If

@@ -56,7 +56,7 @@ Public Class TAtributoDetalle
             ' value to another attribute means deleting it and inserting it again.
             vSQL.SetValue("Nombre", New TValue(_Cols.Nombre))
             vSQL.SetValue("Fec_Actualizacion", New TValue(Now))
-            vSQL.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Id))
+            vSQL.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If vSQL.Execute Then
                 Return True
             Else
@@ -78,7 +78,7 @@ Public Class TAtributoDetalle
             Dim lsql = New TQuery(_Transaccion.Conexion)
             lsql.Selected(New TField("A", "Atributo_Detalle_Id"))
             lsql.From(New TFrom("Articulo_Atributo_Detalle", "A", True))
-            lsql.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Id))
+            lsql.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If lsql.Open() Then
                 If lsql.RowCount > 0 Then
                     _MsgError = "Hay registros relacionados con el detalle, por tanto no se puede eliminar"
@@ -89,7 +89,7 @@ Public Class TAtributoDetalle
             End If
             Dim vSQL As New TDelete(_Transaccion.Conexion)
             vSQL.Table = "Atributo_Detalle"
-            vSQL.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Id))
+            vSQL.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If vSQL.Execute Then
                 Return True
             Else
@@ -111,7 +111,7 @@ Public Class TAtributoDetalle
             vsql.Selected(New TField("A", "Atributo_Id"))
             vsql.Selected(New TField("A", "Nombre"))
             vsql.From(New TFrom("Atributo_Detalle", "A", True))
-            vsql.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Id))
+            vsql.Where(New TField("Atributo_Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If vsql.Open() Then
                 If vsql.RowCount > 0 Then
                     _Eof = False
@@ -151,7 +151,7 @@ Public Class TAtributoDetalle
             ' stays empty and no ORDER BY is added.
             lsql.Selected(New TField("A", "Tipo_Orden"))
             lsql.From(New TFrom("Atributo", "A", True))
-            lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+            lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             If lsql.Open() Then
                 If lsql.RowCount > 0 Then
                     vTipo_Orden = lsql.Data.Rows(0)("Tipo_Orden")
@@ -168,9 +168,9 @@ Public Class TAtributoDetalle
             lsql.From(New TFrom("Atributo_Detalle", "A", True))
             ' Any other TipoFiltro adds no filter and returns the values of every attribute.
             If Param.TipoFiltro = TParam.Nombre Then
-                lsql.Where(New TField("A", "Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                lsql.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Indice Then
-                lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+                lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             ' Only "MA" and "AU" add an ORDER BY. Any other value leaves the row order to the
             ' database.
@@ -212,7 +212,7 @@ Public Class TAtributoDetalle
 
             lsql.Selected(New TField("A", "Tipo_Orden"))
             lsql.From(New TFrom("Atributo", "A", True))
-            lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+            lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             If lsql.Open() Then
                 If lsql.RowCount > 0 Then
                     vTipo_Orden = lsql.Data.Rows(0)("Tipo_Orden")
@@ -226,9 +226,9 @@ Public Class TAtributoDetalle
             lsql.Selected(New TField("A", "Nombre", "Nombre"))
             lsql.From(New TFrom("Atributo_Detalle", "A", True))
             If Param.TipoFiltro = TParam.Nombre Then
-                lsql.Where(New TField("A", "Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                lsql.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Indice Then
-                lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+                lsql.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             If vTipo_Orden = "MA" Then
                 lsql.OrdenBy(New TField("A", "Atributo_Id"), TipoOrden.Ascendente)

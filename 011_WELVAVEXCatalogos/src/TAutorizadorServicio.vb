@@ -302,7 +302,7 @@ Public Class TAutorizadorServicio
 				If Param.TipoFiltro = TParam.Id Then
 					.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 				ElseIf Param.TipoFiltro = TParam.Nombre Then
-					.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+					.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 				ElseIf Param.TipoFiltro = TParam.Estado Then
 					' The Estado filter always selects state "A" and ignores any value in
 					' Param.
@@ -374,7 +374,7 @@ Public Class TAutorizadorServicio
 				If Param.TipoFiltro = TParam.Id Then
 					.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 				ElseIf Param.TipoFiltro = TParam.Nombre Then
-					.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+					.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 				ElseIf Param.TipoFiltro = TParam.Estado Then
 					.Where(New TField("A", "Autorizador_Estado"), OperadoresFiltros.Igual, New TValue("A"))
 				End If

@@ -264,8 +264,8 @@ Public Class TAutorizadorServicioBitacora
                 ' The dates are compared as strings in FechaSQL format, so FechaDesde and
                 ' FechaHasta must use the same format for the ordering to hold. Both bounds are
                 ' inclusive.
-                .Where(New TDateTOString(New TField("A", "Bitacora_Fecha"), FormatoFechas.FechaSQL), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-                .Where(New TDateTOString(New TField("A", "Bitacora_Fecha"), FormatoFechas.FechaSQL), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+                .Where(New TDateTOString(New TField("A", "Bitacora_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                .Where(New TDateTOString(New TField("A", "Bitacora_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ' These two conditions join the log to Autorizador_Servicio on company and
                 ' authorizer. Log rows with no matching authorizer do not appear.
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -314,8 +314,8 @@ Public Class TAutorizadorServicioBitacora
 
                 ' Newest first. Bitacora_Id breaks ties between entries that share the same
                 ' timestamp.
-                .OrdenBy(New TField("A", "Bitacora_Fecha"), TipoOrden.Desc)
-                .OrdenBy(New TField("A", "Bitacora_Id"), TipoOrden.Desc)
+                .OrdenBy(New TField("A", "Bitacora_Fecha"), TipoOrden.Descendente)
+                .OrdenBy(New TField("A", "Bitacora_Id"), TipoOrden.Descendente)
             End With
             If Q.Open Then
                 _Eof = (Q.RowCount <= 0)

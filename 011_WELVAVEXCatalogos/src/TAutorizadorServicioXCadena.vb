@@ -100,9 +100,9 @@ Public Class TAutorizadorServicioXCadena
                 .SetValue("AxC_Activa_Confirmacion_Recargas", New TValue(Me._Cols.Autorizador_Activa_Confirmacion_Recargas))
                 .SetValue("AxC_URL_Paquetes", New TValue(Me._Cols.Autorizador_URL_Paquetes))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Autorizador_Id))
-                .Where(New TField("Cadena_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Cadena_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Autorizador_Id))
+                .Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Cadena_Id))
 
                 If .Execute Then
                     Modify = True
@@ -129,9 +129,9 @@ Public Class TAutorizadorServicioXCadena
 
             With Q
                 .Table = "Autorizador_Servicio_x_Cadena"
-                .Where(New TField("Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Autorizador_Id))
-                .Where(New TField("Cadena_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Cadena_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Autorizador_Id))
+                .Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Cadena_Id))
                 If .Execute Then
                     Remove = True
                 Else
@@ -174,9 +174,9 @@ Public Class TAutorizadorServicioXCadena
                 .Selected(New TField("A", "AxC_Activa_Confirmacion_Recargas"))
                 .Selected(New TField("A", "AxC_URL_Paquetes"))
                 .From(New TFrom("Autorizador_Servicio_x_Cadena", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Autorizador_Id))
-                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Cadena_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Autorizador_Id))
+                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Cadena_Id))
                 If .Open Then
                     If .RowCount > 0 Then
                         Me._Eof = False
@@ -235,14 +235,14 @@ Public Class TAutorizadorServicioXCadena
                 .From(New TFrom("Cadena", "B", True))
                 ' These two conditions join each setting to its chain on company and chain id, so
                 ' settings whose chain has no matching Cadena row are left out.
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.IgualQue, New TField("B", "Cadena_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Param.Empresa))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' Without the Cod_Autorizador filter type, every authorizer of the company is
                 ' listed.
                 If Param.TipoFiltro = TParam.Cod_Autorizador Then
-                    .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Param.Autorizador))
+                    .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Autorizador))
                 End If
 
             End With
@@ -300,12 +300,12 @@ Public Class TAutorizadorServicioXCadena
 
                 .From(New TFrom("Autorizador_Servicio_x_Cadena", "A", True))
                 .From(New TFrom("Cadena", "B", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.IgualQue, New TField("B", "Cadena_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Param.Empresa))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Param.TipoFiltro = TParam.Cod_Autorizador Then
-                    .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Param.Autorizador))
+                    .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Autorizador))
                 End If
 
             End With
@@ -385,10 +385,10 @@ Public Class TAutorizadorServicioXCadena
 
                 .From(New TFrom("Autorizador_Servicio_x_Cadena", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.IgualQue, New TValue(Me._Cols.Autorizador_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Autorizador_Id))
                 ' The active flag is compared with the value 1.
-                .Where(New TField("A", "AxC_Activo"), OperadoresFiltros.IgualQue, New TValue(1))
+                .Where(New TField("A", "AxC_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
                 If .Open Then
                     If .RowCount > 0 Then

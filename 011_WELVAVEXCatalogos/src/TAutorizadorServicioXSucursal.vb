@@ -393,7 +393,7 @@ Public Class TAutorizadorServicioXSucursal
             ' This join is left outer so an authorizer with no row in
             ' Autorizador_Servicio_x_Cadena still appears. Its D columns are then null, which is
             ' why AxC_Terminal is wrapped in an IsNull.
-            Dim oJoin_AxC As New TJoin(TTipoJoin.LeftOuter, "Autorizador_Servicio_x_Cadena", "D", True)
+            Dim oJoin_AxC As New TJoin(TTipoJoin.Left, "Autorizador_Servicio_x_Cadena", "D", True)
             oJoin_AxC.Where(New TField("A", "Emp_Id"), , New TField("D", "Emp_Id"))
             oJoin_AxC.Where(New TField("A", "Autorizador_Id"), , New TField("D", "Autorizador_Id"))
             ' The chain is taken from the branch row C, so every branch of the same chain shares
@@ -411,7 +411,7 @@ Public Class TAutorizadorServicioXSucursal
             ' example, Id 20 with parametrization "1" and no chain row gives 0, and Id 1500 gives
             ' "0" whatever its settings.
             Dim oCase_chk As New TCase(Nothing, New TValue("0"), "Codigo")
-            oCase_chk.AddWhen(New TField("A", "Autorizador_Id"), OperadoresFiltros.Less, New TValue(1000), oCase_AxC)
+            oCase_chk.AddWhen(New TField("A", "Autorizador_Id"), OperadoresFiltros.Menor, New TValue(1000), oCase_AxC)
 
             ' This first half of the union lists the company's authorizers that have no assignment
             ' at this branch, with chk False and Codigo "0".
@@ -425,7 +425,7 @@ Public Class TAutorizadorServicioXSucursal
             oData_Configurados.From(New TFrom("Autorizador_Servicio", "A", True))
 
             oData_Configurados.Where(New TField("A", "Emp_Id"), , New TValue(Param.Empresa))
-            oData_Configurados.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.NotExists, New TField("Select Autorizador_Id From dbo.Autorizador_Servicio_x_Sucursal Where Emp_Id = " & Param.Empresa & " And Suc_Id = " & Param.Sucursal))
+            oData_Configurados.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.No_En, New TField("Select Autorizador_Id From dbo.Autorizador_Servicio_x_Sucursal Where Emp_Id = " & Param.Empresa & " And Suc_Id = " & Param.Sucursal))
 
             ' This second half lists the assigned authorizers with chk True and the computed
             ' Codigo. Together the two halves give each authorizer once, with its current

@@ -173,12 +173,12 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
             ' Any other TipoFiltro leaves only the company filter, which lists every authorizer of
             ' the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                qList.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Igual_que, New TConjunto(Param.Nombre))
+                qList.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Igual, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 qList.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            qList.OrdenBy(New TField("A", "Autorizador_Nombre"), TipoOrden.ASC)
+            qList.OrdenBy(New TField("A", "Autorizador_Nombre"), TipoOrden.Ascendente)
 
             If qList.Open Then
                 ' Unlike ListKey, an empty result still returns True, so callers must check Eof to
@@ -220,12 +220,12 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
             qList.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                qList.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Igual_que, New TConjunto(Param.Nombre))
+                qList.Where(New TField("A", "Autorizador_Nombre"), OperadoresFiltros.Igual, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 qList.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            qList.OrdenBy(New TField("A", "Autorizador_Nombre"), TipoOrden.ASC)
+            qList.OrdenBy(New TField("A", "Autorizador_Nombre"), TipoOrden.Ascendente)
 
             If qList.Open Then
                 ' Rows map straight onto the record; only Id, Nombre and Activo are filled.
@@ -265,8 +265,8 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
                 .Where(New TField("AXT", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXS", "Emp_Id"))
                 .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
                 .Where(New TField("AXT", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("AXS", "Autorizador_Id"))
-                .Where(New TField("AXS", "AxS_Sucursal_Codigo"), OperadoresFiltros.Distinto, New TValue(""))
-                .Where(New TField("AXS", "AxS_Sucursal_Codigo"), OperadoresFiltros.Distinto, New TValue("0"))
+                .Where(New TField("AXS", "AxS_Sucursal_Codigo"), OperadoresFiltros.Diferente, New TValue(""))
+                .Where(New TField("AXS", "AxS_Sucursal_Codigo"), OperadoresFiltros.Diferente, New TValue("0"))
             End With
 
             Dim jAXC As New TJoin(TTipoJoin.Inner, "Autorizador_X_Caja", "AXC", True)
@@ -336,7 +336,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
             qList.Where(New TField("A", "Autorizador_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
             ' Rows come back in the card's AxT_Orden priority rather than by name.
-            qList.OrdenBy(New TField("B", "AxT_Orden"), TipoOrden.ASC)
+            qList.OrdenBy(New TField("B", "AxT_Orden"), TipoOrden.Ascendente)
 
             If qList.Open Then
                 _Lista = (From A As DataRow In qList.Data.Rows
@@ -370,7 +370,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
             qList.Where(New TField("A", "Autorizador_Activo"), OperadoresFiltros.Igual, New TValue(1))
             qList.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
 
-            qList.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.ASC)
+            qList.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Ascendente)
 
             If qList.Open Then
                 _Lista = (From A As DataRow In qList.Data.Rows
@@ -398,7 +398,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
         qCount.Selected(New TField("A", "Autorizador_Nombre", "Nombre"))
         qCount.From(New TFrom("Autorizador_Tarjeta", "A", True))
         qCount.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-        qCount.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Inferior_Mayor_que, New TValue(1))
+        qCount.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Mayor, New TValue(1))
         qCount.Where(New TField("A", "Autorizador_Activo"), OperadoresFiltros.Igual, New TValue(True))
         If qCount.Open Then
             If qCount.RowCount > 0 Then
@@ -426,7 +426,7 @@ Public Class TAutorizadorTarjeta : Inherits TManagerTable
                 .From(New TFrom("Autorizador_Errores", "AE", True))
                 .Where(New TField("AE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("AE", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Autorizador_Id))
-                .OrdenBy(New TField("AE", "Consecutivo"), TipoOrden.ASC)
+                .OrdenBy(New TField("AE", "Consecutivo"), TipoOrden.Ascendente)
                 If .Open Then
                     If .RowCount > 0 Then
                         'INICIO | OBTENIENDO REGISTROS

@@ -161,7 +161,7 @@ Public Class TAutorizadorTarjetaRespuesta
 
             ' Any filter type other than these two lists every response code of the company.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Fil_Nom_Cod Then
-                Consultar.Where(New TField("A", "Tarjeta_Respuesta_Nombre"), OperadoresFiltros.OpBusqueda, New TConjunto(Param.Nombre))
+                Consultar.Where(New TField("A", "Tarjeta_Respuesta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Fil_Cod Then
                 Consultar.Where(New TField("A", "Tarjeta_Respuesta_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else

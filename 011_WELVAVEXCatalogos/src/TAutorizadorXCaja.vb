@@ -435,7 +435,7 @@ Public Class TAutorizadorXCaja
                 .Where(New TField("AxS", "Suc_Id"), New TValue(pSuc_Id))
                 .Where(New TField("AT", "Autorizador_Id"), New TField("AxS", "Autorizador_Id"))
                 ' A branch code of "0" counts as no branch link, so its codes come back as null.
-                .Where(New TField("AxS", "AxS_Sucursal_Codigo"), OperadoresFiltros.NotEqual, New TValue("0"))
+                .Where(New TField("AxS", "AxS_Sucursal_Codigo"), OperadoresFiltros.Diferente, New TValue("0"))
             End With
 
             ' This join reads both AxS and ATO, so it must stay after J2 and J3. When either of

@@ -205,7 +205,7 @@ Public Class TBanco
                 Query.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Banco_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Banco_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Acepta_Cheque Then
                 ' This filter always asks for True; no value from Param is read for it.
@@ -263,7 +263,7 @@ Public Class TBanco
                 Query.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Banco_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Banco_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Acepta_Cheque Then
                 Query.Where(New TField("A", "Banco_Acepta_Cheque"), OperadoresFiltros.Igual, New TValue(True))

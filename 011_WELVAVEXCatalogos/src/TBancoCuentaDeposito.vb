@@ -246,7 +246,7 @@ Public Class TBancoCuentaDeposito
             ElseIf Param.TipoFiltro = TParam.Activo Then
                 Q.Where(New TField("A", "Cuenta_Activa"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             End If
-            Q.OrdenBy(New TField("A", "Cuenta_Id"), TipoOrden.ASC)
+            Q.OrdenBy(New TField("A", "Cuenta_Id"), TipoOrden.Ascendente)
             If Q.Open() Then
                 ' An empty result still counts as success. It returns True with _Eof set to
                 ' True.
@@ -292,7 +292,7 @@ Public Class TBancoCuentaDeposito
             Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' This list always filters by the bank in Param.Id, whatever TipoFiltro holds.
             Q.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
-            Q.OrdenBy(New TField("A", "Cuenta_Id"), TipoOrden.ASC)
+            Q.OrdenBy(New TField("A", "Cuenta_Id"), TipoOrden.Ascendente)
             If Q.Open() Then
                 ' Each row becomes a new record object, in ascending Cuenta_Id order. No rows
                 ' gives an empty list, not Nothing.

@@ -96,10 +96,10 @@ Public Class TBitacoraAseguradora
             ' state is written.
             _Modify.SetValue("Aseguradora_Bitacora_Fecha_Respuesta", New TValue(Now))
 
-            _Modify.Where(New TField("Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-            _Modify.Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            _Modify.Where(New TField("Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
-            _Modify.Where(New TField("Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
+            _Modify.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Modify.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Modify.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            _Modify.Where(New TField("Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
 
             If _Modify.Execute Then
                 ' Item approvals are written only when a table named "Detalle" exists.
@@ -112,13 +112,13 @@ Public Class TBitacoraAseguradora
                         _Modify.Table = "Aseguradora_Bitacora_Detalle"
                         _Modify.SetValue("Detalle_Aprobado", New TValue(odr("Detalle_Aprobado")))
 
-                        _Modify.Where(New TField("Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-                        _Modify.Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-                        _Modify.Where(New TField("Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
-                        _Modify.Where(New TField("Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
+                        _Modify.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                        _Modify.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                        _Modify.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                        _Modify.Where(New TField("Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
                         ' Lines are matched by Detalle_Id, so an article that appears twice in one
                         ' log keeps the approval of each of its lines.
-                        _Modify.Where(New TField("Detalle_Id"), OperadoresFiltros.Equal, New TValue(odr("Detalle_Id")))
+                        _Modify.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(odr("Detalle_Id")))
 
                         If Not _Modify.Execute Then
                             Throw New Exception("No se ha podido actualizar la bitácora de la solicitud.")
@@ -158,13 +158,13 @@ Public Class TBitacoraAseguradora
             ' deleted by this method.
             _Remove.Table = "Aseguradora_Bitacora_Encabezado"
 
-            _Remove.Where(New TField("Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-            _Remove.Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            _Remove.Where(New TField("Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
-            _Remove.Where(New TField("Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
+            _Remove.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Remove.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Remove.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            _Remove.Where(New TField("Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
             ' The request id is part of the filter, so it must match the stored value or nothing
             ' is removed.
-            _Remove.Where(New TField("Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
+            _Remove.Where(New TField("Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
 
             If _Remove.Execute Then
                 Return True
@@ -212,15 +212,15 @@ Public Class TBitacoraAseguradora
 
             _Query.From(New TFrom("Aseguradora_Bitacora_Encabezado", "A", True))
 
-            _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-            _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
+            _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
 
             ' A request id of 0 switches the lookup to the log id.
             If _Cols.Aseguradora_Bitacora_Solicitud_id = 0 Then
-                _Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
+                _Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
             Else
-                _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
+                _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
             End If
 
             If _Query.Open Then
@@ -290,12 +290,12 @@ Public Class TBitacoraAseguradora
 
             _Query.From(New TFrom("Aseguradora_Bitacora_Encabezado", "A", True))
 
-            _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-            _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
+            _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
             ' Bitacora_Id is not filtered, so every log of the request for this company, branch
             ' and register is listed.
-            _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
+            _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
 
             If _Query.Open Then
                 ' An empty result still returns True. Callers must check Eof to tell "no logs"
@@ -393,11 +393,11 @@ Public Class TBitacoraAseguradora
 
         _Query.From(New TFrom("Aseguradora_Bitacora_Detalle", "A", True))
 
-        _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
-        _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-        _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Equal, New TValue(_Cols.Caja_id))
-        _Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bitacora_Id))
-        _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Equal, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
+        _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        _Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+        _Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
+        _Query.Where(New TField("A", "Aseguradora_Bitacora_Solicitud_id"), OperadoresFiltros.Igual, New TValue(_Cols.Aseguradora_Bitacora_Solicitud_id))
 
         If _Query.Open Then
             If _Cols.Detalle Is Nothing Then
@@ -575,7 +575,7 @@ Public Class TBitacoraAseguradora
 
         _Query.Selected(New TMax(New TField("A", "Bitacora_Id"), "Maximo"))
         _Query.From(New TFrom("Aseguradora_Bitacora_Encabezado", "A", True))
-        _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_id))
+        _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
 
         If _Query.Open Then
             If IsDBNull(_Query.Data.Rows(0)("Maximo")) Then

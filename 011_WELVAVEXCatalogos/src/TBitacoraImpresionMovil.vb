@@ -75,7 +75,7 @@ Public Class TBitacoraImpresionMovil : Inherits TManagerTable
         Try
             ' The inner join drops any log row whose Bitacora_Usuario_Crea has no matching
             ' Seg_Usuario. Such entries can be inserted but never come back from ListKey.
-            Dim Join As New TJoin(dobles.TTipoJoin.Inner_Join, "Seg_Usuario", "B", True)
+            Dim Join As New TJoin(dobles.TTipoJoin.Inner, "Seg_Usuario", "B", True)
             Join.Where(New dobles.TField("A", "Bitacora_Usuario_Crea"), dobles.OperadoresFiltros.Igual, New dobles.TField("B", "Usuario_Id"))
 
             Dim sSql As New dobles.TQuery(_Transaccion.Conexion)

@@ -66,8 +66,8 @@ Public Class TBitacoraPrecios
             Query.Selected(New TField("A", "Bitacora_Fecha_Reversion"))
             Query.Selected(New TField("A", "Bitacora_Usuario_Reversion"))
             Query.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
-            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Emp_Id)))
+            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
             If Query.Open() Then
                 If Query.RowCount > 0 Then
                     _Eof = False
@@ -110,17 +110,17 @@ Public Class TBitacoraPrecios
             Query.Selected(_TCase)
             Query.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
             Query.From(New TFrom("Seg_Usuario", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Query.Where(New TField("B", "Usuario_Id"), OperadoresFiltros._Igual, New TField("A", "Usuario_Id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
             ' _Id filters by log id and _Nombre filters with LIKE on the user name. Any other
             ' TipoFiltro lists every log of the company.
             If Param.TipoFiltro = TParam._Id Then
-                Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam._Nombre Then
-                Query.Where(New TField("B", "Usuario_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("B", "Usuario_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             ' The newest logs come first, and logs with the same date are ordered by user name.
-            Query.OrdenBy("A", "Bitacora_Fecha", TipoOrden._Desc)
+            Query.OrdenBy("A", "Bitacora_Fecha", TipoOrden.Descendente)
             Query.OrdenBy("B", "Usuario_Nombre")
             If Query.Open() Then
                 _Eof = (Query.RowCount <= 0)
@@ -157,10 +157,10 @@ Public Class TBitacoraPrecios
             Query.Selected(New TField("B", "Suc_Nombre", "Nombre"))
             Query.From(New TFrom("AXS_Bitacora_Precio_Detalle", "A", True))
             Query.From(New TFrom("Sucursal", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
-            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Emp_Id)))
+            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             If Query.Open() Then
                 Dim nRow As DataRow = Nothing
                 nRow = Query.Data.NewRow
@@ -179,10 +179,10 @@ Public Class TBitacoraPrecios
                 Query.Selected(New TField("B", "Articulo_Nombre", "Nombre"))
                 Query.From(New TFrom("AXS_Bitacora_Precio_Detalle", "A", True))
                 Query.From(New TFrom("Articulo_Info", "B", True))
-                Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
-                Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
-                Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-                Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+                Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Emp_Id)))
+                Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
+                Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 If Query.Open() Then
                     nRow = Query.Data.NewRow
                     ' An empty Id is the value Consultar_Detalle takes as "every article".
@@ -227,20 +227,20 @@ Public Class TBitacoraPrecios
             Query.From(New TFrom("AXS_Bitacora_Precio_Detalle", "A", True))
             Query.From(New TFrom("Sucursal", "B", True))
             Query.From(New TFrom("Articulo_Info", "C", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
-            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Emp_Id)))
+            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
             ' A branch id of 0 means all branches, which matches the "Todas" row that
             ' ConsultarSucursalesArticulos puts first.
             If pSuc_Id <> 0 Then
-                Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue((pSuc_Id)))
+                Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue((pSuc_Id)))
             End If
             If pArticulo_Id <> "" Then
-                Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue((pArticulo_Id)))
+                Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue((pArticulo_Id)))
             End If
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Query.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("C", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             Query.OrdenBy("B", "Suc_Nombre")
             Query.OrdenBy("C", "Articulo_Nombre")
             If Query.Open() Then
@@ -339,9 +339,9 @@ Public Class TBitacoraPrecios
             Query.Selected(New TField("A", "Bitacora_Fecha_Reversion"))
             Query.Selected(New TField("A", "Bitacora_Usuario_Reversion"))
             Query.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros._Igual, New TValue(Param.Usuario))
-            Query.OrdenBy("A", "Bitacora_Fecha", TipoOrden._Desc)
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Usuario))
+            Query.OrdenBy("A", "Bitacora_Fecha", TipoOrden.Descendente)
             If Query.Open() Then
                 _Tabla = (From _Rows In Query.Data.Rows
                          Select New TRegBitacoraPrecios With {.Bitacora_Id = _Rows("Bitacora_Id"), _
@@ -399,7 +399,7 @@ Public Class TBitacoraPrecios
             Query.Selected(New TField("A", "Articulo_Margen5"))
             Query.Selected(New TField("A", "Articulo_Margen6"))
             Query.From(New TFrom("AXS_Bitacora_Precio_Detalle", "A", True))
-            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
+            Query.Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
             If Query.Open() Then
                 _Tabla = (From _Rows In Query.Data.Rows
                          Select New TRegAxSBitacoraPrecioDetalle With {.DestalleId = _Rows("Detalle_Id"), _
@@ -468,11 +468,11 @@ Public Class TBitacoraPrecios
             ' The company and log id select the detail rows, and the other three conditions match
             ' each one to its branch and article row in Articulo_x_Sucursal. Articles of the log
             ' with no such row are not changed.
-            _Update.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Emp_Id)))
-            _Update.Where(New TField("B", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue((_Cols.Bitacora_Id)))
-            _Update.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            _Update.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            _Update.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+            _Update.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Emp_Id)))
+            _Update.Where(New TField("B", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue((_Cols.Bitacora_Id)))
+            _Update.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            _Update.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Update.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             If Not _Update.Execute() Then
                 Throw New Exception(_Update.MSG_Error)
             End If
@@ -518,7 +518,7 @@ Public Class TBitacoraPrecios
         Dim Query As New TQuery(_Transaccion.Conexion)
         Query.Selected(New TMax(New TField("A", "Bitacora_Id"), "Maximo"))
         Query.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
-        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If Query.Open Then
             If Not IsDBNull(Query.Data.Rows(0).Item("Maximo")) Then
                 Return Query.Data.Rows(0).Item("Maximo") + 1
@@ -544,8 +544,8 @@ Public Class TBitacoraPrecios
             nUpdate.SetValue("Bitacora_Estado", New TValue("RE"))
             nUpdate.SetValue("Bitacora_Fecha_Reversion", New TField("Getdate()"))
             nUpdate.SetValue("Bitacora_Usuario_Reversion", New TValue(_Cols.Usuario_Reversion))
-            nUpdate.Where(New TField("Bitacora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bitacora_Id))
-            nUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            nUpdate.Where(New TField("Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
+            nUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             If Not nUpdate.Execute() Then
                 Throw New Exception(nUpdate.MSG_Error)
             End If
@@ -716,11 +716,11 @@ Public Class TBitacoraPrecios
                 End If
             End With
             '------------------------ Actualizar Tabla con precios Nuevos
-            Dim _Join As New TJoin(TTipoJoin._Inner_Join, "Articulo_x_Sucursal", "AXS", True)
+            Dim _Join As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AXS", True)
             With _Join
-                .Where(New TField("ASBPD", "Emp_Id"), OperadoresFiltros._Igual, New TField("AXS", "Emp_Id"))
-                .Where(New TField("ASBPD", "Suc_Id"), OperadoresFiltros._Igual, New TField("AXS", "Suc_Id"))
-                .Where(New TField("ASBPD", "Articulo_Id"), OperadoresFiltros._Igual, New TField("AXS", "Articulo_Id"))
+                .Where(New TField("ASBPD", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXS", "Emp_Id"))
+                .Where(New TField("ASBPD", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXS", "Suc_Id"))
+                .Where(New TField("ASBPD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
             End With
             With New TUpdate(_Transaccion.Conexion)
                 .Table = "AXS_Bitacora_Precio_Detalle"
@@ -740,8 +740,8 @@ Public Class TBitacoraPrecios
                 .From(_Join)
                 ' Only the detail rows of this log are updated. Bitacora_Id must already be set by
                 ' Insertar_Encabezado.
-                .Where(New TField("ASBPD", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("ASBPD", "Bitacora_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bitacora_Id))
+                .Where(New TField("ASBPD", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("ASBPD", "Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
                 End If

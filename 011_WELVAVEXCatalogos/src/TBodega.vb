@@ -39,15 +39,15 @@ Public Class TBodega
       Dim vRolUsuarioLogeado As Integer = 0
       Dim vVerTodasReportes As Boolean = False
 
-      Dim InnerJoinRL As New TJoin(TTipoJoin.INNER_JOIN, "Seg_Rol", "B", True)
-      InnerJoinRL.Where(New TField("A", "Rol_Id"), OperadoresFiltros.operadorIgualQue, New TField("B", "Rol_Id"))
+      Dim InnerJoinRL As New TJoin(TTipoJoin.Inner, "Seg_Rol", "B", True)
+      InnerJoinRL.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
       Dim vObjData As New TQuery(_Transaccion.Conexion)
       vObjData.Selected(New TField("A", "Rol_Id"))
       vObjData.Selected(New TField("B", "Rol_Ver_Todas_Sucursal_Rep"))
       vObjData.From(New TFrom("Seg_Usuario", "A", True))
       vObjData.From(InnerJoinRL)
-      vObjData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+      vObjData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       If vObjData.Open Then
         If vObjData.RowCount > 0 Then
           vRolUsuarioLogeado = vObjData.Data.Rows(0).Item("Rol_Id")
@@ -59,51 +59,51 @@ Public Class TBodega
         Throw New Exception(vObjData.MSG_Error)
       End If
 
-      Dim InnerJoinN1 As New TJoin(TTipoJoin.INNER_JOIN, "Nivel1", "B", True)
-      InnerJoinN1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("B", "Emp_Id"))
+      Dim InnerJoinN1 As New TJoin(TTipoJoin.Inner, "Nivel1", "B", True)
+      InnerJoinN1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 
-      Dim InnerJoinN2 As New TJoin(TTipoJoin.INNER_JOIN, "Nivel2", "C", True)
-      InnerJoinN2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("C", "Emp_Id"))
-      InnerJoinN2.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("C", "Nivel1_Id"))
+      Dim InnerJoinN2 As New TJoin(TTipoJoin.Inner, "Nivel2", "C", True)
+      InnerJoinN2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+      InnerJoinN2.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
 
-      Dim InnerJoinN3 As New TJoin(TTipoJoin.INNER_JOIN, "Nivel3", "D", True)
-      InnerJoinN3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Emp_Id"))
-      InnerJoinN3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Nivel1_Id"))
-      InnerJoinN3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Nivel2_Id"))
+      Dim InnerJoinN3 As New TJoin(TTipoJoin.Inner, "Nivel3", "D", True)
+      InnerJoinN3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+      InnerJoinN3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+      InnerJoinN3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
 
-      Dim InnerJoinS As New TJoin(TTipoJoin.INNER_JOIN, "Sucursal", "E", True)
-      InnerJoinS.Where(New TField("D", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Emp_Id"))
-      InnerJoinS.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Nivel1_Id"))
-      InnerJoinS.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Nivel2_Id"))
-      InnerJoinS.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Nivel3_Id"))
+      Dim InnerJoinS As New TJoin(TTipoJoin.Inner, "Sucursal", "E", True)
+      InnerJoinS.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+      InnerJoinS.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
+      InnerJoinS.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel2_Id"))
+      InnerJoinS.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
 
-      Dim InnerJoinB As New TJoin(TTipoJoin.INNER_JOIN, "Bodega", "F", True)
-      InnerJoinB.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("F", "Emp_Id"))
-      InnerJoinB.Where(New TField("E", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TField("F", "Suc_Id"))
+      Dim InnerJoinB As New TJoin(TTipoJoin.Inner, "Bodega", "F", True)
+      InnerJoinB.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+      InnerJoinB.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
 
-      Dim InnerJoinESU As New TJoin(TTipoJoin.INNER_JOIN, "Seg_Empresa_x_Usuario", "G", True)
-      InnerJoinESU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("G", "Emp_Id"))
+      Dim InnerJoinESU As New TJoin(TTipoJoin.Inner, "Seg_Empresa_x_Usuario", "G", True)
+      InnerJoinESU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
 
-      Dim InnerJoinSUU As New TJoin(TTipoJoin.INNER_JOIN, "Seg_Sucursal_x_Usuario", "H", True)
-      InnerJoinSUU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("H", "Emp_Id"))
-      InnerJoinSUU.Where(New TField("E", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TField("H", "Suc_Id"))
-      InnerJoinSUU.Where(New TField("G", "Usuario_Id"), OperadoresFiltros.operadorIgualQue, New TField("H", "Usuario_Id"))
+      Dim InnerJoinSUU As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "H", True)
+      InnerJoinSUU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+      InnerJoinSUU.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("H", "Suc_Id"))
+      InnerJoinSUU.Where(New TField("G", "Usuario_Id"), OperadoresFiltros.Igual, New TField("H", "Usuario_Id"))
 
-      Dim InnerJoinZ As New TJoin(TTipoJoin.INNER_JOIN, "Zona", "I", True)
-      InnerJoinZ.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("I", "Emp_Id"))
-      InnerJoinZ.Where(New TField("E", "Zona_Id"), OperadoresFiltros.operadorIgualQue, New TField("I", "Zona_Id"))
+      Dim InnerJoinZ As New TJoin(TTipoJoin.Inner, "Zona", "I", True)
+      InnerJoinZ.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+      InnerJoinZ.Where(New TField("E", "Zona_Id"), OperadoresFiltros.Igual, New TField("I", "Zona_Id"))
 
-      Dim InnerJoinTS As New TJoin(TTipoJoin.INNER_JOIN, "Tipo_Sucursal", "J", True)
-      InnerJoinTS.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("J", "Emp_Id"))
-      InnerJoinTS.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.operadorIgualQue, New TField("J", "TipoSucursal_Id"))
+      Dim InnerJoinTS As New TJoin(TTipoJoin.Inner, "Tipo_Sucursal", "J", True)
+      InnerJoinTS.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+      InnerJoinTS.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("J", "TipoSucursal_Id"))
 
-      Dim InnerJoinCA As New TJoin(TTipoJoin.INNER_JOIN, "Cadena", "K", True)
-      InnerJoinCA.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("K", "Emp_Id"))
-      InnerJoinCA.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.operadorIgualQue, New TField("K", "Cadena_Id"))
+      Dim InnerJoinCA As New TJoin(TTipoJoin.Inner, "Cadena", "K", True)
+      InnerJoinCA.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id"))
+      InnerJoinCA.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.Igual, New TField("K", "Cadena_Id"))
 
-      Dim InnerJoinCXU As New TJoin(TTipoJoin.INNER_JOIN, "Seg_Cadena_x_Rol", "L", True)
-      InnerJoinCXU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("L", "Emp_Id"))
-      InnerJoinCXU.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.operadorIgualQue, New TField("L", "Cadena_Id"))
+      Dim InnerJoinCXU As New TJoin(TTipoJoin.Inner, "Seg_Cadena_x_Rol", "L", True)
+      InnerJoinCXU.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
+      InnerJoinCXU.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.Igual, New TField("L", "Cadena_Id"))
 
       ' The same query object that read the role is reused for the main query, so it is cleared
       ' before the new fields, tables and filters are added.
@@ -147,20 +147,20 @@ Public Class TBodega
       vObjData.From(InnerJoinZ)
       vObjData.From(InnerJoinTS)
       vObjData.From(InnerJoinCA)
-      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
+      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
       If vVerTodasReportes = True Then
-        vObjData.Where(New TField("L", "Rol_Id"), OperadoresFiltros.operadorIgualQue, New TValue(vRolUsuarioLogeado))
+        vObjData.Where(New TField("L", "Rol_Id"), OperadoresFiltros.Igual, New TValue(vRolUsuarioLogeado))
       Else
-        vObjData.Where(New TField("G", "Usuario_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+        vObjData.Where(New TField("G", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       End If
 
       ' Rows with id 0 at any level, branch or warehouse are left out of the result.
-      vObjData.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("E", "Suc_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
+      vObjData.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
       vObjData.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
       vObjData.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
@@ -253,9 +253,9 @@ Public Class TBodega
       Upd.SetValue("Bodega_Fec_Actualizacion", New TValue(Now()))
       ' The Where matches all three key parts because Bodega_Id is unique only within a company
       ' and branch.
-      Upd.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Upd.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Upd.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Upd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Upd.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Upd.Execute Then
         Return True
       Else
@@ -277,9 +277,9 @@ Public Class TBodega
     Try
       _Bitacora.Concepto = Me.GetType.Name
       Dim Del As New TDelete(_Transaccion.Conexion) With {.Table = "Bodega"}
-      Del.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Del.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Del.Execute Then
         ' The log entry is added only after the delete has succeeded, and it is saved in its own
         ' transaction.
@@ -357,9 +357,9 @@ Public Class TBodega
       vObjData.Selected(New TField("A", "Bodega_Existencia_Disponible"))
       vObjData.Selected(New TField("A", "Bodega_Conversion_Automatica_Hijos_Padres"))
       vObjData.From(New TFrom("Bodega", "A", True))
-      vObjData.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      vObjData.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      vObjData.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      vObjData.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      vObjData.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      vObjData.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If vObjData.Open Then
         If vObjData.RowCount > 0 Then
           _Eof = False
@@ -398,15 +398,15 @@ Public Class TBodega
       MiObjData.Selected(New TField("A", "Bodega_Responsable", "Responsable"))
 
       MiObjData.From(New TFrom("Bodega", "A", True))
-      MiObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-      MiObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Sucursal))
+      MiObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+      MiObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
       ' Any TipoFiltro other than ID or Nombre adds no filter, so every warehouse of the branch
       ' is listed.
       If Param.TipoFiltro = TParam.ID Then
-        MiObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+        MiObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       ElseIf Param.TipoFiltro = TParam.Nombre Then
         ' The name filter is a LIKE match through TConjunto, not an exact comparison.
-        MiObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+        MiObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       End If
       MiObjData.OrdenBy(New TField("A", "Bodega_Nombre"), TipoOrden.Ascendente)
       If MiObjData.Open Then
@@ -443,12 +443,12 @@ Public Class TBodega
       vObjData.Selected(New TField("A", "Bodega_Responsable", "Responsable"))
 
       vObjData.From(New TFrom("Bodega", "A", True))
-      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Sucursal))
+      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
       If Param.TipoFiltro = TParam.ID Then
-        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       ElseIf Param.TipoFiltro = TParam.Nombre Then
-        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       End If
       If vObjData.Open Then
         vDatos = (From A As Object In vObjData.Data.Rows
@@ -485,20 +485,20 @@ Public Class TBodega
       ' When Param.Todas is False, Tipo_Mov_Sucursal_Bodega is joined by keys through the Where
       ' conditions below. Only warehouses with at least one movement-type row are kept.
       If Param.Todas = False Then vObjData.From(New TFrom("Tipo_Mov_Sucursal_Bodega", "B", True))
-      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Sucursal))
+      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
       If Param.TipoFiltro = TParam.ID Then
-        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       ElseIf Param.TipoFiltro = TParam.Nombre Then
-        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       End If
       If Param.Todas = False Then
-        vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Emp_Id"))
-        vObjData.Where(New TField("B", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Suc_Id"))
-        vObjData.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Bodega_Id"))
+        vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        vObjData.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        vObjData.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
         ' A TipoMovId of 0 means no movement-type filter.
         If Param.TipoMovId <> 0 Then
-          vObjData.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.TipoMovId))
+          vObjData.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.TipoMovId))
         End If
       End If
 
@@ -542,20 +542,20 @@ Public Class TBodega
       ' When Param.Todas is True, every warehouse of the branch is listed, whatever movement
       ' types it has.
       If Param.Todas = False Then vObjData.From(New TFrom("Tipo_Mov_Sucursal_Bodega", "B", True))
-      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Sucursal))
+      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+      vObjData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
       If Param.TipoFiltro = TParam.ID Then
-        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
+        vObjData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       ElseIf Param.TipoFiltro = TParam.Nombre Then
-        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+        vObjData.Where(New TField("A", "Bodega_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       End If
       If Param.Todas = False Then
-        vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Emp_Id"))
-        vObjData.Where(New TField("B", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Suc_Id"))
-        vObjData.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Bodega_Id"))
+        vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        vObjData.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        vObjData.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
         ' Unlike ListSucursal, the Tipo_Id filter is applied whenever Todas is False, including
         ' when TipoMovId is 0.
-        vObjData.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.TipoMovId))
+        vObjData.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.TipoMovId))
       End If
 
       vObjData.GroupBy("A", "Bodega_Id")
@@ -608,25 +608,25 @@ Public Class TBodega
       vObjData.From(New TFrom("Nivel3", "D", True))
       vObjData.From(New TFrom("Sucursal", "E", True))
       vObjData.From(New TFrom("Bodega", "F", True))
-      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-      vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Emp_Id"))
-      vObjData.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("C", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("B", "Emp_Id"))
-      vObjData.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("B", "Nivel1_Id"))
-      vObjData.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("D", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("C", "Emp_Id"))
-      vObjData.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("C", "Nivel1_Id"))
-      vObjData.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.operadorIgualQue, New TField("C", "Nivel2_Id"))
+      vObjData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+      vObjData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+      vObjData.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+      vObjData.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+      vObjData.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+      vObjData.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+      vObjData.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
       ' Ids equal to 0 are excluded at every level, the same as in the report version.
-      vObjData.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("E", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Emp_Id"))
-      vObjData.Where(New TField("E", "Suc_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
-      vObjData.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Nivel1_Id"))
-      vObjData.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Nivel2_Id"))
-      vObjData.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.operadorIgualQue, New TField("D", "Nivel3_Id"))
-      vObjData.Where(New TField("F", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Emp_Id"))
-      vObjData.Where(New TField("F", "Suc_Id"), OperadoresFiltros.operadorIgualQue, New TField("E", "Suc_Id"))
-      vObjData.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.operadorDiferenteA, New TValue(0))
+      vObjData.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+      vObjData.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
+      vObjData.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+      vObjData.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+      vObjData.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
+      vObjData.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+      vObjData.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+      vObjData.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.Diferente, New TValue(0))
       vObjData.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
       vObjData.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
       vObjData.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
@@ -692,9 +692,9 @@ Public Class TBodega
     Try
       _Bitacora.Concepto = Me.GetType.Name
       Dim Del As New TDelete(_Transaccion.Conexion) With {.Table = "Bodega"}
-      Del.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Del.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Del.Execute Then
         ' The log entry is added only after the delete has succeeded. It records the statement
         ' that was run along with the warehouse keys.
@@ -803,9 +803,9 @@ Public Class TBodega
     Try
       _Bitacora.Concepto = Me.GetType.Name
       Dim Del As New TDelete(_Transaccion.Conexion) With {.Table = "Inv_Posicion_X"}
-      Del.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Del.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Del.Execute Then
         Return True
       Else
@@ -824,9 +824,9 @@ Public Class TBodega
     Try
       _Bitacora.Concepto = Me.GetType.Name
       Dim Del As New TDelete(_Transaccion.Conexion) With {.Table = "Inv_Posicion_Y"}
-      Del.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Del.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Del.Execute Then
         Return True
       Else
@@ -845,9 +845,9 @@ Public Class TBodega
     Try
       _Bitacora.Concepto = Me.GetType.Name
       Dim Del As New TDelete(_Transaccion.Conexion) With {.Table = "Inv_Posicion_Z"}
-      Del.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-      Del.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
-      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Bodega_Id))
+      Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Del.Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
       If Del.Execute Then
         Return True
       Else
@@ -892,8 +892,8 @@ Public Class TBodega
     Dim MyData As New TQuery(_Transaccion.Conexion())
     MyData.Selected(New TMax(New TField("A", "Bodega_Id"), "Maximo"))
     MyData.From(New TFrom("Bodega", "A", True))
-    MyData.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-    MyData.Where(New TField("Suc_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Suc_Id))
+    MyData.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+    MyData.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
     If MyData.Open Then
       If IsDBNull(MyData.Data.Rows(0).Item("Maximo")) Then
         Return 1

@@ -182,7 +182,7 @@ Public Class TCFSorteo : Inherits TManagerTable
             Tabla.Selected(New TField("A", "Sorteo_Nombre", "Nombre"))
             Tabla.Selected(New TField("A", "Sorteo_Valor_Accion", "[Valor Acción]"))
             Tabla.Selected(Inicializa)
-            Tabla.Selected(New TDateTOString(New TField("A", "Sorteo_Fecha"), FormatoFechas.dd_MM_yyyy, "Fecha"))
+            Tabla.Selected(New TDateTOString(New TField("A", "Sorteo_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             Tabla.Selected(New TField("A", "CF_Id", "[CF]"))
 
             Tabla.From(New TFrom("Cliente_Frecuente_Sorteo", "A", True))
@@ -194,7 +194,7 @@ Public Class TCFSorteo : Inherits TManagerTable
             ElseIf Param.TipoFiltro = TParam.ClienteFrecuente Then
                 Tabla.Where(New TField("A", "CF_Id"), , New TValue(Param.ClienteFrecuente))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Sorteo_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Sorteo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Tabla.Open Then

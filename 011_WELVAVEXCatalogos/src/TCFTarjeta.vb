@@ -188,14 +188,14 @@ Public Class TCFTarjeta
 
             ' Any other TipoFiltro adds no filter, so every card of the company is returned.
             If Param.TipoFiltro = TParam.Id Then
-                Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.OpIn, New TConjunto(CStr(Param.Id)))
+                Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.En, New TConjunto(CStr(Param.Id)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' Cards with an empty holder name are left out of name searches.
-                Query.Where(New TField("A", "CF_Tarjeta_Nombre"), OperadoresFiltros.OpNotIn, New TValue(""))
+                Query.Where(New TField("A", "CF_Tarjeta_Nombre"), OperadoresFiltros.No_En, New TValue(""))
                 ' The filter is matched against the name and the card id joined into one string.
-                Query.Where(New TField("A", "CF_Tarjeta_Nombre + A.CF_Tarjeta_Id"), OperadoresFiltros.OpIn, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "CF_Tarjeta_Nombre + A.CF_Tarjeta_Id"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cliente Then
-                Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.OpIn, New TConjunto(CStr(Param.Cliente)))
+                Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(CStr(Param.Cliente)))
             End If
             ' Sorts by the padded alias ID1 rather than by the raw id.
             Query.OrdenBy("", "ID1")
@@ -250,11 +250,11 @@ Public Class TCFTarjeta
             Query.Where(New TField("A", "Emp_Id"), , New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Id Then
-                Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.OpIn, New TConjunto(CStr(Param.Id)))
+                Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.En, New TConjunto(CStr(Param.Id)))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' Unlike List, this name filter does not leave out empty names and does not add
                 ' the card id.
-                Query.Where(New TField("A", "CF_Tarjeta_Nombre"), OperadoresFiltros.OpIn, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "CF_Tarjeta_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then
@@ -434,7 +434,7 @@ Public Class TCFTarjeta
                 .Where(New TField("CF_Id"), , New TValue(_Cols.CF_Id))
                 ' Excludes the card being edited, so saving a card with its own customer again is
                 ' not a clash.
-                .Where(New TField("CF_Tarjeta_Id"), OperadoresFiltros.OpNotIn, New TValue(_Cols.CF_Tarjeta_Id))
+                .Where(New TField("CF_Tarjeta_Id"), OperadoresFiltros.No_En, New TValue(_Cols.CF_Tarjeta_Id))
                 .Where(New TField("Cliente_Id"), , New TValue(_Cols.Cliente_Id))
 
                 If .Open Then

@@ -116,7 +116,7 @@ Public Class TCFTarjetaActiva
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "CF_Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "CF_Tarjeta_Descripcion"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "CF_Tarjeta_Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then
@@ -191,13 +191,13 @@ Public Class TCFTarjetaActiva
             ' its pair with AND, and the two pairs are joined with OR. The range is accepted only
             ' when no row comes back.
             Query.WhereOR( _
-                New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MayorIgual, New TField("CF_Tarjeta_Desde"), Nothing), _
-                New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MenorIgual, New TField("CF_Tarjeta_Hasta"), Nothing) _
+                New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MayorOIgual, New TField("CF_Tarjeta_Desde"), Nothing), _
+                New TWhere(New TValue(_Cols.Desde), OperadoresFiltros.MenorOIgual, New TField("CF_Tarjeta_Hasta"), Nothing) _
                 )
 
             Query.WhereOR( _
-                New TWhere(New TValue(_Cols.Hasta), OperadoresFiltros.MayorIgual, New TField("CF_Tarjeta_Desde"), Nothing), _
-                New TWhere(New TValue(_Cols.Hasta), OperadoresFiltros.MenorIgual, New TField("CF_Tarjeta_Hasta"), Nothing) _
+                New TWhere(New TValue(_Cols.Hasta), OperadoresFiltros.MayorOIgual, New TField("CF_Tarjeta_Desde"), Nothing), _
+                New TWhere(New TValue(_Cols.Hasta), OperadoresFiltros.MenorOIgual, New TField("CF_Tarjeta_Hasta"), Nothing) _
                 )
 
             ' A failed query counts as invalid, and its message is kept for the caller.

@@ -267,12 +267,12 @@ Public Class TCadena
             ' With any other TipoFiltro only the company filter applies, and every chain of that
             ' company is returned.
             If Param.TipoFiltro = TParam.Nombre Then
-                Obj.Where(New TField("A", "Cadena_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Obj.Where(New TField("A", "Cadena_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Clave Then
                 Obj.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.ASC)
+            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascendente)
 
             If Obj.Open Then
                 _Eof = (Obj.RowCount <= 0)
@@ -311,12 +311,12 @@ Public Class TCadena
             Obj.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Obj.Where(New TField("A", "Cadena_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Obj.Where(New TField("A", "Cadena_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Clave Then
                 Obj.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
-            Obj.OrdenBy("A", "Cadena_Nombre", TipoOrden.ASC)
+            Obj.OrdenBy("A", "Cadena_Nombre", TipoOrden.Ascendente)
 
             If Obj.Open Then
                 ' The keys used here must match the aliases in the select above, including the
@@ -444,9 +444,9 @@ Public Class TCadena
             Obj.SpName = "CU_Contador_Cadena_Control"  'Nombre del SP
             ' The parameters are passed by position, so their order must match the procedure's
             ' signature: company, chain, key.
-            Obj.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            Obj.Param(New TValue(pCadena), TTipoParamSP.Entrada)
-            Obj.Param(New TValue(pLlave), TTipoParamSP.Entrada)
+            Obj.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            Obj.Param(New TValue(pCadena), TTipoParamSP.Input)
+            Obj.Param(New TValue(pLlave), TTipoParamSP.Input)
             If Obj.Execute() Then
                 Obj.Data.TableName = "Cosecutivo"
                 If _Data.Tables.Contains("Cosecutivo") Then _Data.Tables.Remove("Cosecutivo")
@@ -485,7 +485,7 @@ Public Class TCadena
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Obj.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
 
-            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.ASC)
+            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascendente)
 
             If Obj.Open Then
                 _Eof = (Obj.RowCount <= 0)
@@ -556,7 +556,7 @@ Public Class TCadena
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Obj.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
 
-            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.ASC)
+            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascendente)
 
             If Obj.Open Then
                 _Eof = (Obj.RowCount <= 0)
@@ -629,7 +629,7 @@ Public Class TCadena
             Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Obj.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
 
-            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.ASC)
+            Obj.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascendente)
 
             If Obj.Open Then
                 _Eof = (Obj.RowCount <= 0)

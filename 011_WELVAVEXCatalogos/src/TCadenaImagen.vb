@@ -51,9 +51,9 @@ Public Class TCadenaImagen
             oCommand.SetValue("Imagen_Fec_Actualizacion", New TValue(Now))
             ' The three filters each carry a single value and together select one image of the
             ' chain.
-            oCommand.Where(New TField("Emp_Id"), OperadoresFiltros.In, New TValue(_Cols.Emp_Id))
-            oCommand.Where(New TField("Cadena_Id"), OperadoresFiltros.In, New TValue(_Cols.Cadena_Id))
-            oCommand.Where(New TField("Imagen_Id"), OperadoresFiltros.In, New TValue(_Cols.Imagen_Id))
+            oCommand.Where(New TField("Emp_Id"), OperadoresFiltros.En, New TValue(_Cols.Emp_Id))
+            oCommand.Where(New TField("Cadena_Id"), OperadoresFiltros.En, New TValue(_Cols.Cadena_Id))
+            oCommand.Where(New TField("Imagen_Id"), OperadoresFiltros.En, New TValue(_Cols.Imagen_Id))
             If oCommand.Execute Then
                 Return True
             Else
@@ -74,8 +74,8 @@ Public Class TCadenaImagen
             oCommand.Table = "Cadena_Imagen"
             ' Filters only on company and chain, so every image of the chain is deleted, whatever
             ' Col.Imagen_Id holds.
-            oCommand.Where(New TField("Emp_Id"), OperadoresFiltros.In, New TValue(_Cols.Emp_Id))
-            oCommand.Where(New TField("Cadena_Id"), OperadoresFiltros.In, New TValue(_Cols.Cadena_Id))
+            oCommand.Where(New TField("Emp_Id"), OperadoresFiltros.En, New TValue(_Cols.Emp_Id))
+            oCommand.Where(New TField("Cadena_Id"), OperadoresFiltros.En, New TValue(_Cols.Cadena_Id))
             If Not oCommand.Execute Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oCommand.MSG_Error, "Remove")
                 _MsgError = oCommand.MSG_Error
@@ -96,9 +96,9 @@ Public Class TCadenaImagen
             oCommand.Selected(New TField("A", "Imagen_Id"))
             oCommand.Selected(New TField("A", "Imagen_Path"))
             oCommand.From(New TFrom("Cadena_Imagen", "A", True))
-            oCommand.Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(_Cols.Emp_Id))
-            oCommand.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.In, New TValue(_Cols.Cadena_Id))
-            oCommand.Where(New TField("A", "Imagen_Id"), OperadoresFiltros.In, New TValue(_Cols.Imagen_Id))
+            oCommand.Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(_Cols.Emp_Id))
+            oCommand.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.En, New TValue(_Cols.Cadena_Id))
+            oCommand.Where(New TField("A", "Imagen_Id"), OperadoresFiltros.En, New TValue(_Cols.Imagen_Id))
             ' Returns True only when a row matches, with that row loaded into Col. With no rows,
             ' Col is reset and _MsgError reads "No hay datos", which is how a caller tells a
             ' missing image from a failed query.
@@ -136,8 +136,8 @@ Public Class TCadenaImagen
             oCommand.Selected(New TField("A", "Imagen_Id", "Id"))
             oCommand.Selected(New TField("A", "Imagen_Path", "Path"))
             oCommand.From(New TFrom("Cadena_Imagen", "A", True))
-            oCommand.Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(Param.Empresa))
-            oCommand.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.In, New TValue(Param.Cadena))
+            oCommand.Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(Param.Empresa))
+            oCommand.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.En, New TValue(Param.Cadena))
 
             ' An empty result still returns True. List does not call Clear, so the new table is
             ' added after any table already in _Data.

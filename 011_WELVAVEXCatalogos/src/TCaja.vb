@@ -334,7 +334,7 @@ Public Class TCaja
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 xQuery.Where(New AccesoDatos.TField("Caja_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                xQuery.Where(New AccesoDatos.TField("Caja_Nombre"), AccesoDatos.OperadoresFiltros.Semejante, New AccesoDatos.TConjunto(Param.Nombre))
+                xQuery.Where(New AccesoDatos.TField("Caja_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             xQuery.OrdenBy(New AccesoDatos.TField("A", "Caja_Nombre"), AccesoDatos.TipoOrden.Ascendente)
@@ -785,8 +785,8 @@ Public Class TCaja
             xQuery.Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Caja_Id))
             ' Getdate() is evaluated by the database server. "Today" therefore follows the
             ' server clock, not the workstation that calls this.
-            xQuery.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Caja_Fec_Ult_Cierre_Z"), AccesoDatos.FormatoFechas.Fecha, ""),
-                         AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TDateTOString(New AccesoDatos.TField("", "Getdate()"), AccesoDatos.FormatoFechas.Fecha, ""))
+            xQuery.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Caja_Fec_Ult_Cierre_Z"), AccesoDatos.FormatoFechas.YYYYMMdd, ""),
+                         AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TDateTOString(New AccesoDatos.TField("", "Getdate()"), AccesoDatos.FormatoFechas.YYYYMMdd, ""))
 
             If xQuery.Open Then
                 Existe = xQuery.RowCount > 0
@@ -816,8 +816,8 @@ Public Class TCaja
         Try
             Dim xQuery As New AccesoDatos.TQuery(_Transaccion.Conexion)
 
-            xQuery.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Caja_Fec_Ult_Cierre_Z_Mensual"), AccesoDatos.FormatoFechas.Fecha, "Fec_Z_Mensual"))
-            xQuery.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("Getdate()"), AccesoDatos.FormatoFechas.Fecha, "Fec_Actual"))
+            xQuery.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Caja_Fec_Ult_Cierre_Z_Mensual"), AccesoDatos.FormatoFechas.YYYYMMdd, "Fec_Z_Mensual"))
+            xQuery.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("Getdate()"), AccesoDatos.FormatoFechas.YYYYMMdd, "Fec_Actual"))
 
             xQuery.From(New AccesoDatos.TFrom("Caja", "A", True))
 

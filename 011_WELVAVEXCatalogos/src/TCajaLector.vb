@@ -234,7 +234,7 @@ Public Class TCajaLector
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' A name filter matches against the port text with the Simila operator, not
                 ' against a register name.
-                Qy.Where(New WELVAVEX.AccesoDatos.TField("Lector_Puerto"), OperadoresFiltros.Simila, New TConjunto(Param.Nombre))
+                Qy.Where(New WELVAVEX.AccesoDatos.TField("Lector_Puerto"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Qy.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Lector_Puerto"), TipoOrden.Ascendente)

@@ -800,11 +800,11 @@ Public Class TCajaResolucion
 
             'Se verifica sino se estan pasando de la fecha maxima
             'Se cambian las fechas a string, para poder realizar consultas.
-            Consulta.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("B", "Resolucion_Fec_Vencimiento"), WELVAVEX.AccesoDatos.FormatoFechas.dd_mm_aaaa, ""), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor_Igual, _
-                         New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("", "Getdate()"), WELVAVEX.AccesoDatos.FormatoFechas.dd_mm_aaaa, ""))
+            Consulta.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("B", "Resolucion_Fec_Vencimiento"), WELVAVEX.AccesoDatos.FormatoFechas.ddMMYYYY, ""), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, _
+                         New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("", "Getdate()"), WELVAVEX.AccesoDatos.FormatoFechas.ddMMYYYY, ""))
 
             'Se agrega un order by por si llegan a haber mas de un registro que sigan las serie
-            Consulta.OrdenBy("B", "Detalle_id", WELVAVEX.AccesoDatos.TipoOrden.ASC)
+            Consulta.OrdenBy("B", "Detalle_id", WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 
             If Consulta.Open = True Then
                 _Eof = IIf(Consulta.RowCount > 0, False, True)
@@ -908,10 +908,10 @@ Public Class TCajaResolucion
                 .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                 .Where(New TField("SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.SubDoc_Tipo_Consecutivo))
-                .Where(New TField("Resolucion_Estado"), OperadoresFiltros.Diferente_Todos, New TConjunto(Estados))
-                .Where(New TDateTOString(New TField("Resolucion_Fec_Vencimiento"), FormatoFechas.dd_mm_aaaa, ""),
+                .Where(New TField("Resolucion_Estado"), OperadoresFiltros.No_En, New TConjunto(Estados))
+                .Where(New TDateTOString(New TField("Resolucion_Fec_Vencimiento"), FormatoFechas.ddMMYYYY, ""),
                         OperadoresFiltros.Menor,
-                        New TDateTOString(New TField("", "Getdate()"), FormatoFechas.dd_mm_aaaa, ""))
+                        New TDateTOString(New TField("", "Getdate()"), FormatoFechas.ddMMYYYY, ""))
 
                 If .Execute = False Then
                     Throw New Exception(.MSG_Error)

@@ -79,8 +79,8 @@ Public Class TCamion
             Query.SetValue("Camion_Volumen", New TValue(_Cols.Volumen))
             Query.SetValue("Suc_Id", New TValue(_Cols.Suc_Id))
             Query.SetValue("Camion_Fec_Actualizacion", New TValue(Now))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Camion_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Camion_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Camion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Camion_Id))
 
             If Query.Execute = False Then
                 MENSAJES.Save_Msg(Me, Query.MSG_Error, "Modify")
@@ -102,8 +102,8 @@ Public Class TCamion
             Dim Query As New TDelete(_Transaccion.Conexion)
 
             Query.Table = "Camion"
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Camion_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Camion_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Camion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Camion_Id))
 
             If Query.Execute = False Then
                 MENSAJES.Save_Msg(Me, Query.MSG_Error, "Remove")
@@ -135,8 +135,8 @@ Public Class TCamion
             Query.Selected(New TField("A", "Camion_Peso_Maximo"))
             Query.Selected(New TField("A", "Camion_Volumen"))
             Query.From(New TFrom("Camion", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Camion_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Camion_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Camion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Camion_Id))
             If Query.Open Then
                 If Query.RowCount > 0 Then
                     _Eof = False
@@ -182,14 +182,14 @@ Public Class TCamion
             Query.Selected(New TField("A", "Camion_Peso_Maximo", "[Peso Máximo]"))
             Query.Selected(New TField("A", "Camion_Volumen", "Volumen"))
             Query.From(New TFrom("Camion", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(Param.Empresa))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any other filter type adds no condition, which lists every truck of the company.
             If Param.TipoFiltro = TParam._Nombre Then
-                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam._Id Then
-                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros._Equal, New TValue(Param.Id))
+                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden._Asc)
+            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden.Ascendente)
 
             If Query.Open() Then
                 _Eof = (Query.RowCount <= 0)
@@ -230,13 +230,13 @@ Public Class TCamion
             Query.Selected(New TField("A", "Camion_Peso_Maximo", "Peso_Máximo"))
             Query.Selected(New TField("A", "Camion_Volumen", "Volumen"))
             Query.From(New TFrom("Camion", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(Param.Empresa))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam._Nombre Then
-                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam._Id Then
-                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros._Equal, New TValue(Param.Id))
+                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden._Asc)
+            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden.Ascendente)
 
             If Query.Open() Then
                 Lst = (From A In Query.Data.Rows.Cast(Of Object)() Select New TRegCamion With {.Camion_Id = A("Id"), .Suc_Id = A("SucId"), .Nombre = A("Nombre"), .Peso_Maximo = A("Peso_Máximo"), .Volumen = A("Volumen")}).ToList
@@ -266,15 +266,15 @@ Public Class TCamion
             Query.Selected(New TField("A", "Camion_Peso_Maximo", "Peso_Máximo"))
             Query.Selected(New TField("A", "Camion_Volumen", "Volumen"))
             Query.From(New TFrom("Camion", "A", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(Param.Empresa))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Unlike Lista, results are limited to the branch passed in Param.CEDI.
-            Query.Where(New TField("Suc_Id"), OperadoresFiltros._Equal, New TValue(Param.CEDI))
+            Query.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
             If Param.TipoFiltro = TParam._Nombre Then
-                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Camion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam._Id Then
-                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros._Equal, New TValue(Param.Id))
+                Query.Where(New TField("A", "Camion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden._Asc)
+            Query.OrdenBy(New TField("A", "Camion_Nombre"), TipoOrden.Ascendente)
 
             If Query.Open() Then
                 Lst = (From A In Query.Data.Rows.Cast(Of Object)() Select New TRegCamion With {.Camion_Id = A("Id"), .Suc_Id = A("SucId"), .Nombre = A("Nombre"), .Peso_Maximo = A("Peso_Máximo"), .Volumen = A("Volumen")}).ToList
@@ -321,7 +321,7 @@ Public Class TCamion
 
         Query.Selected(New TMax(New TField("A", "Camion_id"), "Maximo"))
         Query.From(New TFrom("Camion", "A", True))
-        Query.Where(New TField("Emp_Id"), OperadoresFiltros._Equal, New TValue(_Cols.Emp_Id))
+        Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If Query.Open Then
             ' A company with no trucks yields a null MAX, so numbering starts at 1.

@@ -183,7 +183,7 @@ Public Class TCampoCustomPredefinido : Inherits TManagerTable
 
             ' Any other TipoFiltro adds no condition and lists every choice of the field.
             If Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("Predefinido_Nombre"), OperadoresFiltros.LIKE, New TConjunto(Param.Nombre))
+                sql.Where(New TField("Predefinido_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 sql.Where(New TField("Predefinido_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

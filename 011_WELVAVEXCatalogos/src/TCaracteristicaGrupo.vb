@@ -185,10 +185,10 @@ Public Class TCaracteristicaGrupo
             If Param.TipoFiltro = TParam.Id Then
                 _Sql.Where(New TField("A", "CaracterGrupo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _Sql.Where(New TField("A", "CaracterGrupo_Nombre"), OperadoresFiltros.Subcadena, New TConjunto(Param.Nombre))
+                _Sql.Where(New TField("A", "CaracterGrupo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            _Sql.OrdenBy(New TField("A", "CaracterGrupo_Orden"), TipoOrden.ASC)
+            _Sql.OrdenBy(New TField("A", "CaracterGrupo_Orden"), TipoOrden.Ascendente)
             If _Sql.Open Then
                 ' Only Id, Nombre and Orden are filled in each item.
                 __Lista = (From A In _Sql.Data.Rows Select New TRegCaracteristicaGrupo() With {.Id = A("Id"), .Nombre = A("Nombre"), .Orden = A("Orden")}).ToList

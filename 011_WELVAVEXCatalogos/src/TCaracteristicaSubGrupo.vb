@@ -84,7 +84,7 @@ Public Class TCaracteristicaSubGrupo
             mQry.SetValue("CaracterSubGrupo_ElegirMultiple", New AccesoDatos.TValue(_Cols.ElegirMultiple))
             mQry.SetValue("Usuario_Id", New AccesoDatos.TValue(_Cols.Usuario_Id))
             mQry.SetValue("Fecha_Ultima_Actualizacion", New AccesoDatos.TValue(Now))
-            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Id))
+            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Id))
 
             If mQry.Execute Then
                 Return True
@@ -116,7 +116,7 @@ Public Class TCaracteristicaSubGrupo
             Dim mQry As New AccesoDatos.TDelete(_Transaccion.Conexion)
 
             mQry.Table = "Caracteristica_SubGrupo"
-            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Id))
+            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Id))
 
             If mQry.Execute Then
                 Return True
@@ -150,7 +150,7 @@ Public Class TCaracteristicaSubGrupo
             mQry.Selected(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden", "Orden"))
             mQry.Selected(New AccesoDatos.TField("A", "CaracterSubGrupo_Imagen", "Imagen"))
             mQry.From(New AccesoDatos.TFrom("Caracteristica_SubGrupo", "A", True))
-            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Id))
+            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Id))
 
             If mQry.Open Then
                 If mQry.RowCount > 0 Then
@@ -197,16 +197,16 @@ Public Class TCaracteristicaSubGrupo
             mQryObj.Selected(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden", "Orden"))
             mQryObj.From(New AccesoDatos.TFrom("Caracteristica_SubGrupo", "A", True))
 
-            mQryObj.Where(New AccesoDatos.TField("A", "CaracterGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(pGrupoId))
+            mQryObj.Where(New AccesoDatos.TField("A", "CaracterGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pGrupoId))
 
             ' Any other filter type leaves only the group condition.
             If Param.TipoFiltro = TParam.Id Then
-                mQryObj.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(Param.Id))
+                mQryObj.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                mQryObj.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Nombre"), AccesoDatos.OperadoresFiltros._Like, New AccesoDatos.TConjunto(Param.Nombre))
+                mQryObj.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
-            mQryObj.OrdenBy(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden"), AccesoDatos.TipoOrden._ASC)
+            mQryObj.OrdenBy(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden"), AccesoDatos.TipoOrden.Ascendente)
 
             If mQryObj.Open Then
                 mQryDat = (From row In mQryObj.Data.Rows.Cast(Of Object)() Select New TRegCaracteristicaSubGrupo With {
@@ -239,7 +239,7 @@ Public Class TCaracteristicaSubGrupo
             mQry.SetValue("CaracterSubGrupo_Imagen", New AccesoDatos.TValue(_Cols.Imagen))
             mQry.SetValue("Usuario_Id", New AccesoDatos.TValue(_Cols.Usuario_Id))
             mQry.SetValue("Fecha_Ultima_Actualizacion", New AccesoDatos.TValue(Now))
-            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Id))
+            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Id))
 
             If mQry.Execute Then
                 Return True
@@ -372,8 +372,8 @@ Public Class TCaracteristicaSubGrupo
             Dim mQry = New AccesoDatos.TQuery(_Transaccion.Conexion)
             mQry.Selected(New AccesoDatos.TField("A", "CaracterSubGrupo_Id"))
             mQry.From(New AccesoDatos.TFrom("Caracteristica_SubGrupo", "A", True))
-            mQry.Where(New AccesoDatos.TField("A", "CaracterGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.CaracterGrupo_Id))
-            mQry.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(pOrden))
+            mQry.Where(New AccesoDatos.TField("A", "CaracterGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.CaracterGrupo_Id))
+            mQry.Where(New AccesoDatos.TField("A", "CaracterSubGrupo_Orden"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pOrden))
 
             If mQry.Open Then
                 If mQry.RowCount > 0 Then
@@ -407,7 +407,7 @@ Public Class TCaracteristicaSubGrupo
             mQry.SetValue("CaracterSubGrupo_Orden", New AccesoDatos.TValue(pNuevoOrden))
             mQry.SetValue("Usuario_Id", New AccesoDatos.TValue(pUsuarioId))
             mQry.SetValue("Fecha_Ultima_Actualizacion", New AccesoDatos.TValue(Now))
-            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(pSubGrupoId))
+            mQry.Where(New AccesoDatos.TField("CaracterSubGrupo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pSubGrupoId))
 
             If mQry.Execute Then
                 Return True

@@ -142,7 +142,7 @@ Public Class TCaracteristicaSubGrupoDetalle
             Dim vQuery As New AccesoDatos.TQuery(_Transaccion.Conexion)
             ' The detail table has no group column, so the join through Caracteristica_SubGrupo
             ' lets the query filter by CaracterGrupo_Id.
-            Dim vJoin As New AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "Caracteristica_SubGrupo", "B", True)
+            Dim vJoin As New AccesoDatos.TJoin(TTipoJoin.Inner, "Caracteristica_SubGrupo", "B", True)
             vJoin.Where(New TField("B", "CaracterSubGrupo_Id"), OperadoresFiltros.Igual, New TField("A", "CaracterSubGrupo_Id"))
             Dim vList As New List(Of TRegCaracteristicaSubGrupoDetalle)
 
@@ -194,12 +194,12 @@ Public Class TCaracteristicaSubGrupoDetalle
             If Param.TipoFiltro = TParam.ID Then
                 vQuery.Where(New TField("A", "CaracterSubGrupoDet_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                vQuery.Where(New TField("A", "CaracterSubGrupoDet_Nombre"), OperadoresFiltros.LIKE_, New TConjunto(Param.Nombre))
+                vQuery.Where(New TField("A", "CaracterSubGrupoDet_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' The list is sorted by display order, the same value that Subir_Nivel and Bajar_Nivel
             ' swap.
-            vQuery.OrdenBy(New TField("A", "CaracterSubGrupoDet_Orden"), TipoOrden.ASC)
+            vQuery.OrdenBy(New TField("A", "CaracterSubGrupoDet_Orden"), TipoOrden.Ascendente)
             If vQuery.Open Then
                 ' Only Id, Nombre, Descripcion and Orden are selected, so CaracterSubGrupo_Id and
                 ' Imagen stay unset in these records.

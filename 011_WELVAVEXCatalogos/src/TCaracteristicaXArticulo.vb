@@ -39,7 +39,7 @@ Public Class TCaracteristicaXArticulo
 
             ' 1. Asignar a las varibles las tablas con los datos que se requieren en el joint (caracteristica_subGrupo_Detalle)
 
-            Dim _JCaractSubGrupoDetalle As TJoin = New TJoin(TTipoJoin.JoinLeft,
+            Dim _JCaractSubGrupoDetalle As TJoin = New TJoin(TTipoJoin.Left,
                                                              "Caracteristica_SubGrupo_Detalle", "B", True)
 
             ' 2. Crear las condiciones que relacionan a la tabla caracteristica_x_Artiulo con Caracteristica_SubGrupo_Detalle
@@ -50,7 +50,7 @@ Public Class TCaracteristicaXArticulo
 
             ' 3. Se crean variables requeridas para la condición de [Caracteristica_SubGrupo]
 
-            Dim _JCaractSubGrupo As TJoin = New TJoin(TTipoJoin.JoinLeft,
+            Dim _JCaractSubGrupo As TJoin = New TJoin(TTipoJoin.Left,
                                                       "Caracteristica_SubGrupo", "C", True)
 
             ' 4. Se establecen las relaciones entre la tabla de Caracteristica_SubGrupo_detalle y Caracteristica_SubGrupo

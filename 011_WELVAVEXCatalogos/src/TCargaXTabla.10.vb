@@ -46,7 +46,7 @@ Partial Public Class TCargaXTabla
 
             ' The inner join keeps only columns whose table is registered in cx_tabla for the same
             ' bd_id and tabla_id.
-            Dim vJoin As New TJoin(TTipoJoin.Inner_Join, "cx_tabla", "B", True)
+            Dim vJoin As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With vJoin
                 .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
                 .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))

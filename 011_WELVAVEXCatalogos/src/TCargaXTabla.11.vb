@@ -201,7 +201,7 @@ Partial Public Class TCargaXTabla
 
                 .SetValue("Prov_Parte", New TValue(""))
 
-                .Where(New TField(pColumna), OperadoresFiltros.Es, New TValue("NULL"))
+                .Where(New TField(pColumna), OperadoresFiltros.Igual, New TValue("NULL"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -218,7 +218,7 @@ Partial Public Class TCargaXTabla
                                                                          ". El valor no puede estar en blanco.|"), " "), " "))
 
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField(pColumna), OperadoresFiltros.Es, New TValue("NULL"))
+                .Where(New TField(pColumna), OperadoresFiltros.Igual, New TValue("NULL"))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -244,7 +244,7 @@ Partial Public Class TCargaXTabla
                                                                          ". El valor debe ser alguno de los siguientes valores  " & String.Join(",", {pValoresXDefecto}) & ".|"), " "), " "))
 
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField(pColumna), OperadoresFiltros.Incluido, New TConjunto(pValoresXDefecto))
+                .Where(New TField(pColumna), OperadoresFiltros.En, New TConjunto(pValoresXDefecto))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If

@@ -24,7 +24,7 @@ Partial Public Class TCargaXTabla
             .Table = pTabla
             .SetValue("MsgError", New TConcat(New TValue("Fila: "), New TConcat(New TField("Linea"), New TValue(". Columna: " & pColumna & ". El valor debe ser un valor numérico.|"), " "), " "))
             .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-            .Where(New TField(pColumna), OperadoresFiltros.[Like], New TField("", "E"))
+            .Where(New TField(pColumna), OperadoresFiltros.Parecido, New TField("", "E"))
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -49,14 +49,14 @@ Partial Public Class TCargaXTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_En, New TConjunto(pValoresXDefecto))
                 Else
                     Dim pValores() As String = pValoresXDefecto.Replace("[", "").Replace("]", "").Split(",")
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser mayor a " & pValores(0) & " y menor a " & pValores(1) & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                     ' The OR carried inside the right-hand field makes the filter read cast <
                     ' min OR cast > max. A value equal to either bound passes.
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor_que, New TField(CDec(pValores(0)) & " OR " & ColumnaCast & " > " & CDec(pValores(1))))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor, New TField(CDec(pValores(0)) & " OR " & ColumnaCast & " > " & CDec(pValores(1))))
                 End If
                 If Not .Execute Then Throw New Exception(.MSG_Error)
             End With
@@ -110,7 +110,7 @@ Partial Public Class TCargaXTabla
                     .Table = pTabla
                     .SetValue("MsgError", New TConcat(New TValue("Fila: "), New TConcat(New TField("Linea"), New TValue(". Columna: " & pColumna & ". El valor no puede ser negativo.|"), " "), " "))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                    .Where(New TField("CONVERT(" & pTipoDato & "," & pColumna & ")"), OperadoresFiltros.Menor_que, New TValue(0))
+                    .Where(New TField("CONVERT(" & pTipoDato & "," & pColumna & ")"), OperadoresFiltros.Menor, New TValue(0))
                     If Not .Execute Then Throw New Exception(.MSG_Error)
                 End With
         End Select
@@ -145,12 +145,12 @@ Partial Public Class TCargaXTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_En, New TConjunto(pValoresXDefecto))
                 Else
                     Dim pValores() As String = pValoresXDefecto.Replace("[", "").Replace("]", "").Split(",")
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser mayor a " & pValores(0) & " y menor a " & pValores(1) & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor_que, New TField(CDec(pValores(0)) & " OR " & ColumnaCast & " > " & CDec(pValores(1))))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor, New TField(CDec(pValores(0)) & " OR " & ColumnaCast & " > " & CDec(pValores(1))))
                 End If
                 If Not .Execute Then Throw New Exception(.MSG_Error)
             End With
@@ -179,7 +179,7 @@ Partial Public Class TCargaXTabla
             ' This compares the raw column before any CONVERT to the target type. Doing it in
             ' this order means a value such as 40000 for smallint gets an error message
             ' instead of an overflow that would abort the statement.
-            .Where(New TField("CONVERT(float, REPLACE(" & pColumna & ", ',', ''))"), OperadoresFiltros.Mayor_que, New TValue(IIf(pTipoDato.ToLower = "smallint", 32767, Integer.MaxValue)))
+            .Where(New TField("CONVERT(float, REPLACE(" & pColumna & ", ',', ''))"), OperadoresFiltros.Mayor, New TValue(IIf(pTipoDato.ToLower = "smallint", 32767, Integer.MaxValue)))
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -189,7 +189,7 @@ Partial Public Class TCargaXTabla
             .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
             ' This runs only on rows that passed the maximum check, so converting to pTipoDato
             ' cannot overflow here.
-            .Where(New TField("CONVERT(" & pTipoDato & ", " & pColumna & ")"), OperadoresFiltros.Menor_que, New TValue(0))
+            .Where(New TField("CONVERT(" & pTipoDato & ", " & pColumna & ")"), OperadoresFiltros.Menor, New TValue(0))
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
 
@@ -200,14 +200,14 @@ Partial Public Class TCargaXTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto.Replace("'", "''") & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_In, New TConjunto(pValoresXDefecto))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.No_En, New TConjunto(pValoresXDefecto))
                 Else
                     Dim pValores() As String = pValoresXDefecto.Replace("[", "").Replace("]", "").Split(",")
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna & ", ' El valor ingresado debe ser mayor a " & pValores(0) & " y menor a " & pValores(1) & ".|')"))
                     .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                     ' The bounds go through CInt, so a bound that is not numeric throws before
                     ' the update runs.
-                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor_que, New TField(CInt(pValores(0)) & " OR " & ColumnaCast & " > " & CInt(pValores(1))))
+                    .Where(New TField(ColumnaCast), OperadoresFiltros.Menor, New TField(CInt(pValores(0)) & " OR " & ColumnaCast & " > " & CInt(pValores(1))))
                 End If
                 If Not .Execute Then Throw New Exception(.MSG_Error)
             End With

@@ -18,8 +18,8 @@ Partial Public Class TCargaXTabla
             .SetValue("MsgError", New TConcat(New TValue("Fila: "),
                                               New TConcat(New TField("Linea"), New TValue(". Columna: " &
                                                                            pColumna & ". El valor debe ser numérico.|"), " "), " "))
-            .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
-            .Where(New TField("ISNUMERIC(" & pColumna & ") & ISNUMERIC(" & pColumna & " + '.0e0')"), OperadoresFiltros.iIgual, New TValue(0))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+            .Where(New TField("ISNUMERIC(" & pColumna & ") & ISNUMERIC(" & pColumna & " + '.0e0')"), OperadoresFiltros.Igual, New TValue(0))
 
 
             If Not .Execute Then
@@ -33,8 +33,8 @@ Partial Public Class TCargaXTabla
             .SetValue("MsgError", New TConcat(New TValue("Fila: "),
                                               New TConcat(New TField("Linea"), New TValue(". Columna: " &
                                                                                             pColumna & ". El valor debe numérico no mayor a 9,223,372,036,854,775,807.|"), " "), " "))
-            .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
-            .Where(New TField("CONVERT(float, " & pColumna & ")"), OperadoresFiltros.iMayorQue, New TValue(9223372036854775807L))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+            .Where(New TField("CONVERT(float, " & pColumna & ")"), OperadoresFiltros.Mayor, New TValue(9223372036854775807L))
 
             If Not .Execute Then
                 Throw New Exception(.MSG_Error)
@@ -48,10 +48,10 @@ Partial Public Class TCargaXTabla
             .SetValue("MsgError", New TConcat(New TValue("Fila: "),
                                               New TConcat(New TField("Linea"), New TValue(". Columna: " &
                                                                                           pColumna & ". El valor debe ser un valor numérico mayor o igual a 0.|"), " "), " "))
-            .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
             ' Rows that failed the ISNUMERIC step already have a MsgError, so they are left
             ' out of this CONVERT comparison.
-            .Where(New TField("CONVERT(" & pTipoDato & ", " & pColumna & ")"), OperadoresFiltros.iMenorQue, New TValue(0))
+            .Where(New TField("CONVERT(" & pTipoDato & ", " & pColumna & ")"), OperadoresFiltros.Menor, New TValue(0))
 
             If Not .Execute Then
                 Throw New Exception(.MSG_Error)
@@ -71,8 +71,8 @@ Partial Public Class TCargaXTabla
                 If pValoresXDefecto.IndexOf("(") > -1 Then
                     .SetValue("MsgError", New TField("CONCAT(MsgError, 'Fila: ', Linea, ' .Columna '," & pColumna &
                                                  ", ' El valor ingresado debe ser alguno de los siguientes " & pValoresXDefecto & ".|')"))
-                    .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
-                    .Where(New TField(lcCampoNum), OperadoresFiltros.iNotIn, New TConjunto(pValoresXDefecto))
+                    .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+                    .Where(New TField(lcCampoNum), OperadoresFiltros.No_En, New TConjunto(pValoresXDefecto))
                 Else
                     ' Example: "[1,100]" becomes {"1", "100"}. Rows below 1 or above 100 are
                     ' flagged, so 1 and 100 pass. With fewer than two parts, or bounds that
@@ -82,8 +82,8 @@ Partial Public Class TCargaXTabla
                                                   ", ' El valor ingresado debe ser mayor a " &
                                                   lcValoresVector(0) & " y menor a " & lcValoresVector(1) & ".|')"))
 
-                    .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
-                    .Where(New TField(lcCampoNum), OperadoresFiltros.iMenorQue,
+                    .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+                    .Where(New TField(lcCampoNum), OperadoresFiltros.Menor,
                            New TField(CLng(lcValoresVector(0)) & " OR " & lcCampoNum &
                                       " > " & CLng(lcValoresVector(1))))
                 End If
@@ -132,17 +132,17 @@ Partial Public Class TCargaXTabla
                 Throw New Exception(lTPromo_Art.MSG_Error)
             End If
 
-            Dim lJoin = New TJoin(TTipoJoin.ljnLEFT_JOIN, pTablaBase, "B", True)
+            Dim lJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
             Dim lSelectNewRows = New TQuery(_Transaccion.Conexion)
             Crear_Columnas_Seleccion_Query_Insert_Temp(pLlaveTabla, pColumnasTabla, lSelectNewRows, "A")
             With lSelectNewRows
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoin)
-                .Where(New TField("A", "MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
             End With
             Dim lInsert As New TInsert(_Transaccion.Conexion)
             Crear_Columnas_Insert_Temp(pTablaBase, pLlaveTabla, pColumnasTabla, lInsert, "Tmp", pUsuario)
@@ -156,10 +156,10 @@ Partial Public Class TCargaXTabla
                 End If
             End With
         Else
-            Dim lJoin = New TJoin(TTipoJoin.ljnINNERJOIN, pTablaBase, "B", True)
+            Dim lJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
 
             ' The update runs before the insert, so it only reaches rows that existed before
@@ -172,17 +172,17 @@ Partial Public Class TCargaXTabla
                 .Table = pTablaBase
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoin)
-                .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
             End With
 
-            Dim lJoinNewRows = New TJoin(TTipoJoin.ljnLEFT_JOIN, pTablaBase, "B", True)
+            Dim lJoinNewRows = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
             Dim lSelectNewRows = New TQuery(_Transaccion.Conexion)
             Crear_Columnas_Insert_Temp_With_Null(pTablaBase, pLlaveTabla, pColumnasTabla, lSelectNewRows, "A", "B")
@@ -190,7 +190,7 @@ Partial Public Class TCargaXTabla
             With lSelectNewRows
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoinNewRows)
-                .Where(New TField("A", "MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
             End With
 
             Dim lInsert As New TInsert(_Transaccion.Conexion)
@@ -241,17 +241,17 @@ Partial Public Class TCargaXTabla
                 Throw New Exception(lTDescuento_Art.MSG_Error)
             End If
 
-            Dim lJoin = New TJoin(TTipoJoin.ljnLEFT_JOIN, pTablaBase, "B", True)
+            Dim lJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
             Dim lSelectNewRows = New TQuery(_Transaccion.Conexion)
             Crear_Columnas_Seleccion_Query_Insert_Temp(pLlaveTabla, pColumnasTabla, lSelectNewRows, "A")
             With lSelectNewRows
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoin)
-                .Where(New TField("A", "MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
             End With
             Dim lInsert As New TInsert(_Transaccion.Conexion)
             Crear_Columnas_Insert_Temp(pTablaBase, pLlaveTabla, pColumnasTabla, lInsert, "Tmp", pUsuario)
@@ -265,10 +265,10 @@ Partial Public Class TCargaXTabla
                 End If
             End With
         Else
-            Dim lJoin = New TJoin(TTipoJoin.ljnINNERJOIN, pTablaBase, "B", True)
+            Dim lJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
 
             ' The update runs before the insert, so it only reaches rows that existed before
@@ -279,17 +279,17 @@ Partial Public Class TCargaXTabla
                 .Table = pTablaBase
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoin)
-                .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
             End With
 
-            Dim lJoinNewRows = New TJoin(TTipoJoin.ljnLEFT_JOIN, pTablaBase, "B", True)
+            Dim lJoinNewRows = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
 
             For Each lcLlave As String In lcLlaveTabla
-                lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+                lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
             Next
             Dim lSelectNewRows = New TQuery(_Transaccion.Conexion)
             Crear_Columnas_Insert_Temp_With_Null(pTablaBase, pLlaveTabla, pColumnasTabla, lSelectNewRows, "A", "B")
@@ -297,7 +297,7 @@ Partial Public Class TCargaXTabla
             With lSelectNewRows
                 .From(New TFrom(pTablaTemp, "A", True))
                 .From(lJoinNewRows)
-                .Where(New TField("A", "MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+                .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
             End With
 
             Dim lInsert As New TInsert(_Transaccion.Conexion)
@@ -350,7 +350,7 @@ Partial Public Class TCargaXTabla
                     ' every affiliate of the policy inactive before the sheet is applied.
                     lUpdPoliza.Table = "Aseguradora_Poliza_Afiliado"
                     lUpdPoliza.SetValue("Afiliado_Activo", New TValue(0))
-                    lUpdPoliza.Where(New TField("Aseguradora_Poliza_Id"), OperadoresFiltros.iIgual, New TValue(.Data.Rows(0)("Aseguradora_Poliza_Id")))
+                    lUpdPoliza.Where(New TField("Aseguradora_Poliza_Id"), OperadoresFiltros.Igual, New TValue(.Data.Rows(0)("Aseguradora_Poliza_Id")))
                     If Not lUpdPoliza.Execute Then
                         Throw New Exception(lUpdPoliza.MSG_Error)
                     End If
@@ -360,10 +360,10 @@ Partial Public Class TCargaXTabla
 
         ' This runs for every action. Affiliates listed in the sheet are rewritten from their
         ' rows, so under action 0 the ones left out of the sheet stay inactive.
-        Dim lJoin = New TJoin(TTipoJoin.ljnINNERJOIN, pTablaBase, "B", True)
+        Dim lJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
 
         For Each lcLlave As String In lcLlaveTabla
-            lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+            lJoin.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
         Next
 
         ' The update runs before the insert, so it only reaches affiliates that existed before
@@ -374,17 +374,17 @@ Partial Public Class TCargaXTabla
             .Table = pTablaBase
             .From(New TFrom(pTablaTemp, "A", True))
             .From(lJoin)
-            .Where(New TField("MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
             If Not .Execute Then
                 Throw New Exception(.MSG_Error)
             End If
         End With
 
-        Dim lJoinNewRows = New TJoin(TTipoJoin.ljnLEFT_JOIN, pTablaBase, "B", True)
+        Dim lJoinNewRows = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
 
         For Each lcLlave As String In lcLlaveTabla
-            lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.iIgual, New TField("B", lcLlave))
+            lJoinNewRows.Where(New TField("A", lcLlave), OperadoresFiltros.Igual, New TField("B", lcLlave))
         Next
         Dim lSelectNewRows = New TQuery(_Transaccion.Conexion)
         Crear_Columnas_Insert_Temp_With_Null(pTablaBase, pLlaveTabla, pColumnasTabla, lSelectNewRows, "A", "B")
@@ -393,7 +393,7 @@ Partial Public Class TCargaXTabla
             .From(New TFrom(pTablaTemp, "A", True))
             .From(lJoinNewRows)
             ' Rows with a MsgError are skipped here and are neither updated nor inserted.
-            .Where(New TField("A", "MsgError"), OperadoresFiltros.iIgual, New TValue(""))
+            .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
         End With
 
         Dim lInsert As New TInsert(_Transaccion.Conexion)

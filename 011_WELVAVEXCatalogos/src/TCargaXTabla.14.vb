@@ -75,7 +75,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join1 As New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         With _OB_Join1
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -93,7 +93,7 @@ Partial Public Class TCargaXTabla
             .From(_OB_Join1)
             ' Staging rows that carry a validation message are skipped by both the update and
             ' the insert, so only rows with an empty MsgError reach the base table.
-            .Where(New TField("MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
@@ -102,7 +102,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join As New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         With _OB_Join
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -112,7 +112,7 @@ Partial Public Class TCargaXTabla
         With _OB_Query
             .From(New TFrom(pTablaTemp, "A", True))
             .From(_OB_Join)
-            .Where(New TField("A", "MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
         End With
 
         'Creamos el Insert con las columnas
@@ -173,7 +173,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join1 As New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         With _OB_Join1
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -185,7 +185,7 @@ Partial Public Class TCargaXTabla
             .From(New TFrom(pTablaTemp, "A", True))
 
             .From(_OB_Join1)
-            .Where(New TField("MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
@@ -194,7 +194,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join As New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         With _OB_Join
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -204,7 +204,7 @@ Partial Public Class TCargaXTabla
         With _OB_Query
             .From(New TFrom(pTablaTemp, "A", True))
             .From(_OB_Join)
-            .Where(New TField("A", "MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
         End With
 
         'Creamos el Insert con las columnas
@@ -236,8 +236,8 @@ Partial Public Class TCargaXTabla
         ' of that supplier. For example, 3 items and 4 agencies give 12 rows. Items whose
         ' supplier has no agency produce none.
         With _OB_Join1
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros._igual, New TField("B", "Prov_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TField("B", "Prov_Id"))
         End With
 
 
@@ -356,7 +356,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join1 As New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         With _OB_Join1
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -368,7 +368,7 @@ Partial Public Class TCargaXTabla
             .From(New TFrom(pTablaTemp, "A", True))
 
             .From(_OB_Join1)
-            .Where(New TField("MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
             If Not .Execute Then Throw New Exception(.MSG_Error)
         End With
@@ -377,7 +377,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join As New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         With _OB_Join
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -387,7 +387,7 @@ Partial Public Class TCargaXTabla
         With _OB_Query
             .From(New TFrom(pTablaTemp, "A", True))
             .From(_OB_Join)
-            .Where(New TField("A", "MsgError"), OperadoresFiltros._igual, New TValue(""))
+            .Where(New TField("A", "MsgError"), OperadoresFiltros.Igual, New TValue(""))
         End With
 
         'Creamos el Insert con las columnas
@@ -438,7 +438,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join1 As New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         With _OB_Join1
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 
@@ -463,7 +463,7 @@ Partial Public Class TCargaXTabla
         Dim _OB_Join As New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         With _OB_Join
             For Each _Tabla As String In Tablas
-                .Where(New TField("A", _Tabla), OperadoresFiltros._igual, New TField("B", _Tabla))
+                .Where(New TField("A", _Tabla), OperadoresFiltros.Igual, New TField("B", _Tabla))
             Next
         End With
 

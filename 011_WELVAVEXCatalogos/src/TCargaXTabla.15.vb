@@ -67,7 +67,7 @@ Partial Public Class TCargaXTabla
         End If
 
         'Actualizacion
-        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaBase, "B", True)
+        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         Dim xsColumCadaLlave As String
         For Each xsColumCadaLlave In Llaves
             ' One equality is added per key column, joining temp alias A to base alias B. For the
@@ -94,7 +94,7 @@ Partial Public Class TCargaXTabla
         End With
 
         'Insercion
-        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaBase, "B", True)
+        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         For Each xsColumCadaLlave In Llaves
             xsJoinInsert.Where(New TField("A", xsColumCadaLlave), OperadoresFiltros.igual, New TField("B", xsColumCadaLlave))
         Next
@@ -179,7 +179,7 @@ Partial Public Class TCargaXTabla
         End If
 
         'Actualizacion
-        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaBase, "B", True)
+        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinUpdate.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -200,7 +200,7 @@ Partial Public Class TCargaXTabla
         End With
 
         'Insercion
-        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaBase, "B", True)
+        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         ' These are the same key equalities as the update join. If the two loops differ, rows
         ' could be both updated and inserted, or neither.
         For Each NCadaLlave In Llaves
@@ -280,7 +280,7 @@ Partial Public Class TCargaXTabla
         End If
 
         'Actualizacion
-        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaBase, "B", True)
+        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinUpdate.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -302,7 +302,7 @@ Partial Public Class TCargaXTabla
         End With
 
         'Insercion
-        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaBase, "B", True)
+        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinInsert.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -379,7 +379,7 @@ Partial Public Class TCargaXTabla
         End If
 
         'Actualizacion
-        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaBase, "B", True)
+        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinUpdate.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -399,7 +399,7 @@ Partial Public Class TCargaXTabla
         End With
 
         'Insercion
-        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaBase, "B", True)
+        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinInsert.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -483,7 +483,7 @@ Partial Public Class TCargaXTabla
         End If
 
         'Actualizacion
-        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.InnerJoin, pTablaBase, "B", True)
+        Dim xsJoinUpdate As TJoin = New TJoin(TTipoJoin.Inner, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinUpdate.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next
@@ -503,7 +503,7 @@ Partial Public Class TCargaXTabla
         End With
 
         'Insercion
-        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.LeftJoin, pTablaBase, "B", True)
+        Dim xsJoinInsert As TJoin = New TJoin(TTipoJoin.Left, pTablaBase, "B", True)
         For Each NCadaLlave In Llaves
             xsJoinInsert.Where(New TField("A", NCadaLlave), OperadoresFiltros.igual, New TField("B", NCadaLlave))
         Next

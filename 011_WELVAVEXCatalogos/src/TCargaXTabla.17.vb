@@ -33,7 +33,7 @@ Partial Public Class TCargaXTabla
 
         ' Joining the groups back on every key column returns each row of a repeated group, not
         ' one row per group, so every affected line is reported.
-        Dim dup As New tjoin(TTipoJoin.INNERjOIN, subquery, "tmp")
+        Dim dup As New tjoin(TTipoJoin.Inner, subquery, "tmp")
         For Each item As String In columnas
             dup.Where(New TField("tmp", item), OperadoresFiltros.Igual, New TField("A", item))
         Next
@@ -86,8 +86,8 @@ Partial Public Class TCargaXTabla
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField(pEmpId))
                 ' Excludes pPromoId so a promotion is never reported against itself.
                 .Where(New TField("", "convert(int,Promocion_Cupon_Id)"), OperadoresFiltros.Diferente, New TField(pPromoId))
-                .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(pFecha_Final))
-                .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(pFecha_Inicial))
+                .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
+                .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
             End With
 
             If Query.Open Then
@@ -182,13 +182,13 @@ Partial Public Class TCargaXTabla
             ' conflict.
             .Where(New TField("", "convert(int,Promocion_Cupon_Id)"), OperadoresFiltros.Diferente, New TField(pPromoid))
 
-            .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(fecha_Final))
+            .Where(New TField("A", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(fecha_Final))
 
-            .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(fecha_inicial))
+            .Where(New TField("A", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(fecha_inicial))
         End With
 
         Const nameTMP As String = "Promocion_Cupon"
-        Dim Fromtmp As New TJoin(TTipoJoin.INNERjOIN, nameTMP, "C", True)
+        Dim Fromtmp As New TJoin(TTipoJoin.Inner, nameTMP, "C", True)
         Fromtmp.Where(New TField("C", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("TMP", "Promocion_Cupon_Id"))
 
         Dim subquery_ValidarExiste As New TQuery(_Transaccion.Conexion)
@@ -202,8 +202,8 @@ Partial Public Class TCargaXTabla
 
             ' Only articles present in the upload and promotions returned by Query are kept. This
             ' gives article and promotion pairs that the update joins back on Articulo_Id.
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, Nothing, Qrelacion)
-            .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.In, Nothing, Query)
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, Nothing, Qrelacion)
+            .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.En, Nothing, Query)
         End With
 
         Dim Actualizar As New TUpdate(_Transaccion.Conexion)
@@ -252,7 +252,7 @@ Partial Public Class TCargaXTabla
             .GroupBy("B", String.Join(" ,B.", columnas) & " HAVING COUNT(*) > 1")
         End With
 
-        Dim dup As New TJoin(TTipoJoin.INNERjOIN, subquery, "tmp")
+        Dim dup As New TJoin(TTipoJoin.Inner, subquery, "tmp")
         For Each item As String In columnas
             dup.Where(New TField("tmp", item), OperadoresFiltros.Igual, New TField("A", item))
         Next
@@ -358,7 +358,7 @@ Partial Public Class TCargaXTabla
                     If ARealizar Then
                         ' A left join keeps every upload row, so rows with no match in the
                         ' dependency table can be selected.
-                        Dim x As New TJoin(TTipoJoin.LEFTjOIN, CStr(dr.Item("Tabla")), "B", True)
+                        Dim x As New TJoin(TTipoJoin.Left, CStr(dr.Item("Tabla")), "B", True)
                         For Each item As String In llave
                             x.Where(New TField("A", item), OperadoresFiltros.Igual, New TField("B", item))
                         Next

@@ -185,7 +185,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
             For Each Llave As String In LlavesTabla
                 ' Requiring every key of the other alias to be NULL keeps only the rows that found
                 ' no match. These are the rows to insert rather than update.
-                .Where(New WELVAVEX.AccesoDatos.TField(pAliasWhere, Llave), WELVAVEX.AccesoDatos.OperadoresFiltros.IsNull, New WELVAVEX.AccesoDatos.TValue("NULL"))
+                .Where(New WELVAVEX.AccesoDatos.TField(pAliasWhere, Llave), WELVAVEX.AccesoDatos.OperadoresFiltros.Es_Nulo, New WELVAVEX.AccesoDatos.TValue("NULL"))
             Next
         End With
 
@@ -239,7 +239,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Dim Msj As String = ""
         Dim llavetabla As String() = pLlaveTabla.ToLower.Split(",")
 
-        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, pTablaTemp, "tmp")
+        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, pTablaTemp, "tmp")
 
         With join
             For Each Field As String In llavetabla
@@ -248,7 +248,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 ' equal. The join therefore finds target rows where another person is already the
                 ' titular for the same policy and certificate.
                 If Field = "afiliado_identificacion" Then
-                    .Where(New WELVAVEX.AccesoDatos.TField("tmp", Field), WELVAVEX.AccesoDatos.OperadoresFiltros.Distinto, New WELVAVEX.AccesoDatos.TField("A", Field))
+                    .Where(New WELVAVEX.AccesoDatos.TField("tmp", Field), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TField("A", Field))
                 Else
                     .Where(New WELVAVEX.AccesoDatos.TField("tmp", Field), New WELVAVEX.AccesoDatos.TField("A", Field))
                 End If
@@ -310,7 +310,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
         Dim Msj As String = ""
         Dim llavetabla As String() = pLlaveTabla.ToLower.Split(",")
 
-        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, pTablaTemp, "tmp")
+        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, pTablaTemp, "tmp")
 
         With join
             For Each Field As String In llavetabla
@@ -371,7 +371,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
             End If
         End With
 
-        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Articulo", "B")
+        Dim join As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Articulo", "B")
         With join
             .Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
@@ -425,7 +425,7 @@ Partial Public Class TCargaXTabla : Inherits WELVAVEX.AccesoTablas.TManagerTable
             .Selected(New WELVAVEX.AccesoDatos.TField("linea"))
             .Selected(New WELVAVEX.AccesoDatos.TField("afiliado_nombre"))
             .From(New WELVAVEX.AccesoDatos.TFrom(ptablaTemp))
-            .Where(New WELVAVEX.AccesoDatos.TField("parentesco_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Distinto, New WELVAVEX.AccesoDatos.TValue(1))
+            .Where(New WELVAVEX.AccesoDatos.TField("parentesco_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(1))
             ' Non-titular members must have a maximum amount of 0 or less. Any positive amount
             ' rejects the line.
             .Where(New WELVAVEX.AccesoDatos.TField("convert(money, afiliado_monto_maximo)"), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor, New WELVAVEX.AccesoDatos.TValue(0))

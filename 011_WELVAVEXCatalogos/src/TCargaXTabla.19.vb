@@ -78,7 +78,7 @@ Partial Public Class TCargaXTabla
             .Where(New AccesoDatos.TField("MsgError"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(""))
             ' The subquery returns every Aseguradora_Id and Poliza_Numero pair that appears more than
             ' once. The outer IN then compares on the insurer and number together.
-            .Where(New AccesoDatos.TField("CONCAT(Aseguradora_Id, '|', Poliza_Numero)"), AccesoDatos.OperadoresFiltros.IN, New AccesoDatos.TField("Select CONCAT(Aseguradora_Id, '|', Poliza_Numero) from  " & ptablaTemp & " group by Aseguradora_Id, Poliza_Numero having    COUNT(Poliza_Numero) > 1"))
+            .Where(New AccesoDatos.TField("CONCAT(Aseguradora_Id, '|', Poliza_Numero)"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TField("Select CONCAT(Aseguradora_Id, '|', Poliza_Numero) from  " & ptablaTemp & " group by Aseguradora_Id, Poliza_Numero having    COUNT(Poliza_Numero) > 1"))
 
             If Not .Execute() Then
                 Throw New Exception(.MSG_Error)
@@ -122,7 +122,7 @@ Partial Public Class TCargaXTabla
 
         ' Inner join to the set of repeated keys, aliased tmp. Every key column must match, so
         ' only rows whose whole key repeats are updated.
-        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, ldtDupl, "tmp")
+        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, ldtDupl, "tmp")
 
         With ldtDuplJoin
             For Each i In lstrValoresLlave
@@ -198,7 +198,7 @@ Partial Public Class TCargaXTabla
 
         ' Matches on company, branch and article together, so an article registered at a different
         ' branch or company does not match.
-        Dim ldtJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Articulo_x_Sucursal", "B", True)
+        Dim ldtJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Articulo_x_Sucursal", "B", True)
 
         With ldtJoin
             .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
@@ -252,7 +252,7 @@ Partial Public Class TCargaXTabla
             .GroupBy("B", String.Join(" ,B.", lstrValoresLlave) & " HAVING COUNT(*) > 1")
         End With
 
-        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, ldtDupl, "tmp")
+        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, ldtDupl, "tmp")
 
         With ldtDuplJoin
             For Each i In lstrValoresLlave
@@ -310,7 +310,7 @@ Partial Public Class TCargaXTabla
             .GroupBy("B", String.Join(" ,B.", lstrValoresLlave) & " HAVING COUNT(*) > 1")
         End With
 
-        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, ldtDupl, "tmp")
+        Dim ldtDuplJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, ldtDupl, "tmp")
 
         With ldtDuplJoin
             For Each i In lstrValoresLlave

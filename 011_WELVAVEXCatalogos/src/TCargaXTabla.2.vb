@@ -76,7 +76,7 @@ Partial Public Class TCargaXTabla
                 ' Only columns with Columna_Cargar = 0 and a non-empty default are returned. These
                 ' are the columns filled automatically rather than by the caller.
                 .Where(New TField("A", "Columna_Cargar"), OperadoresFiltros.Igual, New TValue(0))
-                .Where(New TField("A", "Columna_ValorxDefecto"), OperadoresFiltros.No_Igual, New TValue(""))
+                .Where(New TField("A", "Columna_ValorxDefecto"), OperadoresFiltros.Diferente, New TValue(""))
                 If .Open Then
                     If .RowCount > 0 Then
                         Dim lRetorno As New List(Of TRegCXTablaColumna)
@@ -303,8 +303,8 @@ Partial Public Class TCargaXTabla
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 ' pSucursal_Ids is handed to TConjunto as one string. Its format must be what
                 ' TConjunto expects for an IN list.
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_Incluido, New TConjunto(pSucursal_Ids))
-                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Esta_Incluido, New TValue(0))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(pSucursal_Ids))
+                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.En, New TValue(0))
                 If .Open Then
                     If .RowCount > 0 Then
                         ' A null Suc_Nombre or Suc_Id makes CType throw, so the whole call returns

@@ -40,7 +40,7 @@ Partial Public Class TCargaXTabla
                         Dim vTablaDependencia As String = vDr("Tabla")
                         vEvaluar = True
                         If vEvaluar = True Then
-                            Dim vJoin As New TJoin(TTipoJoin.Izquierdo, vDr("Tabla"), "B", True)
+                            Dim vJoin As New TJoin(TTipoJoin.Left, vDr("Tabla"), "B", True)
                             For Each p In vLlaves
                                 vJoin.Where(New TField("A", p), OperadoresFiltros.Igual, New TField("B", p))
                             Next
@@ -58,9 +58,9 @@ Partial Public Class TCargaXTabla
                                     ' this key is reported as a login that already exists rather
                                     ' than a missing one.
                                     If vDr("Tabla") = "Seg_Usuario" And p = "Usuario_Login" Then
-                                        .Where(New TField("B", p), OperadoresFiltros.NoNulo, New TValue("NULL"))
+                                        .Where(New TField("B", p), OperadoresFiltros.No_Es_Nulo, New TValue("NULL"))
                                     Else
-                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
+                                        .Where(New TField("B", p), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                                     End If
                                 Next
 
@@ -97,7 +97,7 @@ Partial Public Class TCargaXTabla
                                 ' unmatched rows, so only keys that exist and are inactive are
                                 ' reported here. Missing keys are reported by the existence check
                                 ' above.
-                                Dim vJoinActivo As New TJoin(TTipoJoin.Izquierdo, vDr("Tabla"), "B", True)
+                                Dim vJoinActivo As New TJoin(TTipoJoin.Left, vDr("Tabla"), "B", True)
                                 For Each p In vLlaves
                                     vJoinActivo.Where(New TField("A", p), OperadoresFiltros.Igual, New TField("B", p))
                                 Next
@@ -192,7 +192,7 @@ Partial Public Class TCargaXTabla
                         Dim vTablaDependencia As String = vDr("Tabla")
                         vEvaluar = True
                         If vEvaluar = True Then
-                            Dim vJoin As New TJoin(TTipoJoin.Izquierdo, vDr("Tabla"), "B", True)
+                            Dim vJoin As New TJoin(TTipoJoin.Left, vDr("Tabla"), "B", True)
                             For Each p In vLlaves
                                 vJoin.Where(New TField("A", p), OperadoresFiltros.Igual, New TField("B", p))
                             Next
@@ -204,9 +204,9 @@ Partial Public Class TCargaXTabla
                                 .From(vJoin)
                                 For Each p In vLlaves
                                     If vDr("Tabla") = "Seg_Usuario" And p = "Usuario_Login" Then
-                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
+                                        .Where(New TField("B", p), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                                     Else
-                                        .Where(New TField("B", p), OperadoresFiltros.Nulo, New TValue("NULL"))
+                                        .Where(New TField("B", p), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
                                     End If
                                 Next
 

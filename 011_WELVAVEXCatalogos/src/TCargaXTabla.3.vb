@@ -70,8 +70,8 @@ Partial Public Class TCargaXTabla
 
             ' A left join, so configured columns come back even without a matching cx_tabla row.
             Dim vJoin As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Left, "cx_tabla", "B", True)
-            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TField("B", "bd_id"))
-            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TField("B", "tabla_id"))
+            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "bd_id"))
+            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "tabla_id"))
 
             Dim vSql As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
             With vSql
@@ -84,9 +84,9 @@ Partial Public Class TCargaXTabla
                 .From(New WELVAVEX.AccesoDatos.TFrom("cx_Tabla_columna", "A", True))
                 .From(vJoin)
 
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(pBD))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(pTabla))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "columna_cargar"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(1))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pBD))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pTabla))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "columna_cargar"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(1))
                 ' Ordering by columna_orden fixes the column order both for validation and for the
                 ' list passed to the action.
                 .OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "columna_orden"))
@@ -111,7 +111,7 @@ Partial Public Class TCargaXTabla
                             .Selected(New WELVAVEX.AccesoDatos.TField("MsgError"))
                             .From(New WELVAVEX.AccesoDatos.TFrom(sTabla1, True))
 
-                            .Where(New WELVAVEX.AccesoDatos.TField("MsgError"), OperadoresFiltros.Distinto, New WELVAVEX.AccesoDatos.TValue(""))
+                            .Where(New WELVAVEX.AccesoDatos.TField("MsgError"), OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(""))
 
                             If .Open Then
                                 If .RowCount > 0 Then
@@ -223,8 +223,8 @@ Partial Public Class TCargaXTabla
             End If
 
             Dim vJoin As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Left, "cx_tabla", "B", True)
-            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TField("B", "bd_id"))
-            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TField("B", "tabla_id"))
+            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "bd_id"))
+            vJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "tabla_id"))
 
             Dim vSql As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
             With vSql
@@ -237,9 +237,9 @@ Partial Public Class TCargaXTabla
                 .From(New WELVAVEX.AccesoDatos.TFrom("cx_Tabla_columna", "A", True))
                 .From(vJoin)
 
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(pBD))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(pTabla))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "columna_cargar"), OperadoresFiltros.Equal, New WELVAVEX.AccesoDatos.TValue(1))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "bd_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pBD))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "tabla_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pTabla))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "columna_cargar"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(1))
                 .OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "columna_orden"))
 
                 If .Open Then
@@ -258,7 +258,7 @@ Partial Public Class TCargaXTabla
                             .Selected(New WELVAVEX.AccesoDatos.TField("MsgError"))
                             .From(New WELVAVEX.AccesoDatos.TFrom(sTabla1, True))
 
-                            .Where(New WELVAVEX.AccesoDatos.TField("MsgError"), OperadoresFiltros.Distinto, New WELVAVEX.AccesoDatos.TValue(""))
+                            .Where(New WELVAVEX.AccesoDatos.TField("MsgError"), OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(""))
 
                             If .Open Then
                                 If .RowCount > 0 Then

@@ -65,7 +65,7 @@ Partial Public Class TCargaXTabla
                 Return valores
             End If
             'Consulta la información de las columnas finales que se cargaran
-            Dim Oj As New TJoin(TTipoJoin.INNER_JOIN, "cx_tabla", "B", True)
+            Dim Oj As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With Oj
                 .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
                 .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
@@ -202,7 +202,7 @@ Partial Public Class TCargaXTabla
                 Return valores
             End If
             'Consulta la información de las columnas finales que se cargaran
-            Dim Oj As New TJoin(TTipoJoin.INNER_JOIN, "cx_tabla", "B", True)
+            Dim Oj As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With Oj
                 .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
                 .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))

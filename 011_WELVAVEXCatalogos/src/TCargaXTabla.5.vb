@@ -152,7 +152,7 @@ Partial Public Class TCargaXTabla
 
             'Obtiene las columnas que existen en la cx_tabla_columna
             Dim pQRY As TQuery
-            Dim pJo As New TJoin(TTipoJoin.Inner_Join, "cx_tabla", "B", True)
+            Dim pJo As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             pJo.Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
             pJo.Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
             pQRY = New TQuery(Me._Transaccion.Conexion)
@@ -198,7 +198,7 @@ Partial Public Class TCargaXTabla
                     pQRYError.From(New TFrom(pTablaTempCarMas, True))
                     ' Rows whose MsgError is empty passed every column check. Any other row blocks
                     ' the whole load.
-                    pQRYError.Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                    pQRYError.Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
                     If pQRYError.Open Then
                         Dim ValorError As String = Nothing
@@ -376,7 +376,7 @@ Partial Public Class TCargaXTabla
 
             'Obtiene las columnas que existen en la cx_tabla_columna
             Dim pQRY As TQuery
-            Dim pJo As New TJoin(TTipoJoin.Inner_Join, "cx_tabla", "B", True)
+            Dim pJo As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             pJo.Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
             pJo.Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
             pQRY = New TQuery(Me._Transaccion.Conexion)
@@ -409,7 +409,7 @@ Partial Public Class TCargaXTabla
                     Dim pQRYError As New TQuery(_Transaccion.Conexion)
                     pQRYError.Selected(New TField("MsgError"))
                     pQRYError.From(New TFrom(pTablaTempCarMas, True))
-                    pQRYError.Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                    pQRYError.Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
                     If pQRYError.Open Then
                         Dim ValorError As String = Nothing

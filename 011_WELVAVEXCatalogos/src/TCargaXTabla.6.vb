@@ -73,7 +73,7 @@ Partial Public Class TCargaXTabla
                 Return start
             End If
 
-            Dim oJoin As New TJoin(TTipoJoin.InnerJoin, "cx_tabla", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With oJoin
                 .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
                 .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
@@ -213,7 +213,7 @@ Partial Public Class TCargaXTabla
                 Return stv
             End If
 
-            Dim oJoin As New TJoin(TTipoJoin.InnerJoin, "cx_tabla", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With oJoin
                 .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
                 .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))

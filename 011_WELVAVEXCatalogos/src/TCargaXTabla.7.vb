@@ -69,10 +69,10 @@ Partial Public Class TCargaXTabla
 
             'Obtener las columnas VÁLIDAS para insertar...
             '-----------------------------------------------
-            Dim JoinColumnas As New TJoin(TTipoJoin.INNER_JOIN, "cx_tabla", "B", True)
+            Dim JoinColumnas As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With JoinColumnas
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.Asignacion, New TField("B", "bd_id"))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Asignacion, New TField("B", "tabla_id"))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
             End With
 
             Dim Q As New TQuery(_Transaccion.Conexion)
@@ -87,11 +87,11 @@ Partial Public Class TCargaXTabla
                 .From(JoinColumnas)
 
 
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.Asignacion, New TValue(pBD))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Asignacion, New TValue(pTabla))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TValue(pBD))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TValue(pTabla))
                 ' Only columns flagged for loading take part in the insert and in the rule checks
                 ' below.
-                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Asignacion, New TValue(1))
+                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Igual, New TValue(1))
 
                 ' The order fixes the column list passed to the insert or update, e.g.
                 ' "col_a,col_b,col_c".
@@ -250,10 +250,10 @@ Partial Public Class TCargaXTabla
 
             'Obtener las columnas VÁLIDAS para insertar...
             '-----------------------------------------------
-            Dim JoinColumnas As New TJoin(TTipoJoin.INNER_JOIN, "cx_tabla", "B", True)
+            Dim JoinColumnas As New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
             With JoinColumnas
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.Asignacion, New TField("B", "bd_id"))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Asignacion, New TField("B", "tabla_id"))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
             End With
 
             Dim Q As New TQuery(_Transaccion.Conexion)
@@ -268,9 +268,9 @@ Partial Public Class TCargaXTabla
                 .From(JoinColumnas)
 
 
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.Asignacion, New TValue(pBD))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Asignacion, New TValue(pTabla))
-                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Asignacion, New TValue(1))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TValue(pBD))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TValue(pTabla))
+                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Igual, New TValue(1))
 
                 .OrdenBy(New TField("A", "columna_orden"))
 

@@ -65,9 +65,9 @@ Partial Public Class TCargaXTabla
                 Return LMsgError_2
             End If
 
-            Dim LFromJoin As TJoin = New TJoin(TTipoJoin.InnerJoin, "cx_tabla", "B", True)
-            LFromJoin.Where(New TField("A", "bd_id"), OperadoresFiltros.EqualsTo, New TField("B", "bd_id"))
-            LFromJoin.Where(New TField("A", "tabla_id"), OperadoresFiltros.EqualsTo, New TField("B", "tabla_id"))
+            Dim LFromJoin As TJoin = New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
+            LFromJoin.Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
+            LFromJoin.Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
 
             Dim oSql As New TQuery(_Transaccion.Conexion)
             With oSql
@@ -81,9 +81,9 @@ Partial Public Class TCargaXTabla
                 .From(New TFrom("cx_Tabla_columna", "A", True))
                 .From(LFromJoin)
 
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.EqualsTo, New TValue(pBD))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.EqualsTo, New TValue(pTabla))
-                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.EqualsTo, New TValue(1))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TValue(pBD))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TValue(pTabla))
+                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Igual, New TValue(1))
 
                 .OrdenBy(New TField("A", "columna_orden"), TipoOrden.Ascendente)
 
@@ -110,7 +110,7 @@ Partial Public Class TCargaXTabla
 
                             .From(New TFrom(LTablaLD_Temporal, True))
 
-                            .Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                            .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
                             If .Open() Then
                                 If .RowCount > 0 Then
@@ -234,9 +234,9 @@ Partial Public Class TCargaXTabla
                 Return LMsgError_2
             End If
 
-            Dim LFromJoin As TJoin = New TJoin(TTipoJoin.InnerJoin, "cx_tabla", "B", True)
-            LFromJoin.Where(New TField("A", "bd_id"), OperadoresFiltros.EqualsTo, New TField("B", "bd_id"))
-            LFromJoin.Where(New TField("A", "tabla_id"), OperadoresFiltros.EqualsTo, New TField("B", "tabla_id"))
+            Dim LFromJoin As TJoin = New TJoin(TTipoJoin.Inner, "cx_tabla", "B", True)
+            LFromJoin.Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TField("B", "bd_id"))
+            LFromJoin.Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TField("B", "tabla_id"))
 
             Dim oSql As New TQuery(_Transaccion.Conexion)
             With oSql
@@ -250,9 +250,9 @@ Partial Public Class TCargaXTabla
                 .From(New TFrom("cx_Tabla_columna", "A", True))
                 .From(LFromJoin)
 
-                .Where(New TField("A", "bd_id"), OperadoresFiltros.EqualsTo, New TValue(pBD))
-                .Where(New TField("A", "tabla_id"), OperadoresFiltros.EqualsTo, New TValue(pTabla))
-                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.EqualsTo, New TValue(1))
+                .Where(New TField("A", "bd_id"), OperadoresFiltros.Igual, New TValue(pBD))
+                .Where(New TField("A", "tabla_id"), OperadoresFiltros.Igual, New TValue(pTabla))
+                .Where(New TField("A", "columna_cargar"), OperadoresFiltros.Igual, New TValue(1))
 
                 .OrdenBy(New TField("A", "columna_orden"), TipoOrden.Ascendente)
 
@@ -272,7 +272,7 @@ Partial Public Class TCargaXTabla
 
                             .From(New TFrom(LTablaLD_Temporal, True))
 
-                            .Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+                            .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
 
                             If .Open() Then
                                 If .RowCount > 0 Then

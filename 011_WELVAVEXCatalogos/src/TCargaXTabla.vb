@@ -75,8 +75,8 @@ Partial Public Class TCargaXTabla
             Q.Selected(New TField("A", "Tabla_Llave"))
             Q.Selected(New TField("A", "Tabla_Titulo"))
             Q.From(New TFrom("CX_Tabla", "A", True))
-            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.IN, New TValue(_Cols.BD_Id))
-            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.IN, New TValue(_Cols.Tabla_Id))
+            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.En, New TValue(_Cols.BD_Id))
+            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.En, New TValue(_Cols.Tabla_Id))
 
             ' A False Open means the query itself failed. Zero rows is a separate case,
             ' reported as "No hay datos".
@@ -129,8 +129,8 @@ Partial Public Class TCargaXTabla
             Q.Selected(New TField("A", "Tabla_Llave"))
             Q.Selected(New TField("A", "Tabla_Titulo"))
             Q.From(New TFrom("CX_Tabla", "A", True))
-            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.IN, New TValue(_Cols.BD_Id))
-            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.IN, New TValue(_Cols.Tabla_Id))
+            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.En, New TValue(_Cols.BD_Id))
+            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.En, New TValue(_Cols.Tabla_Id))
 
             ' Same load path as ListKey, with the same rules for no data and for a failed
             ' query.
@@ -218,8 +218,8 @@ Partial Public Class TCargaXTabla
             Q.Selected(New TField("A", "Tabla_Dep_Nombre"))
             Q.Selected(New TField("A", "Tabla_Dep_LLave"))
             Q.From(New TFrom("CX_Tabla_Dependencia", "A", True))
-            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.IN, New TValue(pBD_Id))
-            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.IN, New TValue(pTabla_Id))
+            Q.Where(New TField("A", "BD_id"), OperadoresFiltros.En, New TValue(pBD_Id))
+            Q.Where(New TField("A", "Tabla_id"), OperadoresFiltros.En, New TValue(pTabla_Id))
             If Q.Open Then
                 If Q.RowCount > 0 Then
                     ' Each CX_Tabla_Dependencia row becomes one pair of dependent table name
@@ -250,7 +250,7 @@ Partial Public Class TCargaXTabla
             Q.From(New TFrom("CX_Tabla", "A", True))
             ' The target table must be registered in CX_Tabla by name. If it is not, or the
             ' lookup fails, an exception is thrown and handled below, and False is returned.
-            Q.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.IN, New TValue(pTabla))
+            Q.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.En, New TValue(pTabla))
 
             If Q.Open Then
                 If Q.RowCount > 0 Then

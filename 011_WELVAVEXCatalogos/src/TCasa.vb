@@ -147,11 +147,11 @@ Public Class TCasa
                 .From(New TFrom("Casa", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Param.TipoFiltro = TParam.Filtro Then
-                    .Where(New TField("A", "Casa_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Casa_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Casa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
-                .OrdenBy(New TField("A", "Casa_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "Casa_Nombre"), TipoOrden.Ascendente)
             End With
             If Resultado.Open Then
                 ListaResultado = Filas(Resultado)

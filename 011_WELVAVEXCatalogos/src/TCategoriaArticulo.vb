@@ -243,7 +243,7 @@ Public Class TCategoriaArticulo
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Coincidencia, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
 
@@ -307,7 +307,7 @@ Public Class TCategoriaArticulo
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Coincidencia, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
 
@@ -369,20 +369,20 @@ Public Class TCategoriaArticulo
 
             ' Left joins keep a category or subcategory that has no children, so it still yields a
             ' row whose deeper id and name columns are DBNull.
-            Dim Jn1 As New TJoin(TTipoJoin.Izq, "SubCategoria_Articulo", "B", True)
+            Dim Jn1 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "B", True)
 
             ' B is matched to the requested company by value. The deeper levels match on the
             ' parent level's key columns.
             Jn1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.igual, New TValue(Param.Empresa))
             Jn1.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.igual, New TField("A", "Categoria_Id"))
 
-            Dim Jn2 As New TJoin(TTipoJoin.Izq, "SubCategoria2_Articulo", "C", True)
+            Dim Jn2 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "C", True)
 
             Jn2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
             Jn2.Where(New TField("C", "Categoria_Id"), OperadoresFiltros.igual, New TField("B", "Categoria_Id"))
             Jn2.Where(New TField("C", "SubCategoria_Id"), OperadoresFiltros.igual, New TField("B", "SubCategoria_Id"))
 
-            Dim Jn3 As New TJoin(TTipoJoin.Izq, "SubCategoria3_Articulo", "D", True)
+            Dim Jn3 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "D", True)
 
             Jn3.Where(New TField("D", "Emp_Id"), OperadoresFiltros.igual, New TField("C", "Emp_Id"))
             Jn3.Where(New TField("D", "Categoria_Id"), OperadoresFiltros.igual, New TField("C", "Categoria_Id"))
@@ -390,7 +390,7 @@ Public Class TCategoriaArticulo
             Jn3.Where(New TField("D", "SubCategoria2_Id"), OperadoresFiltros.igual, New TField("C", "SubCategoria2_Id"))
 
 
-            Dim Jn4 As New TJoin(TTipoJoin.Izq, "SubCategoria4_Articulo", "E", True)
+            Dim Jn4 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "E", True)
 
             Jn4.Where(New TField("E", "Emp_Id"), OperadoresFiltros.igual, New TField("C", "Emp_Id"))
             Jn4.Where(New TField("E", "Categoria_Id"), OperadoresFiltros.igual, New TField("D", "Categoria_Id"))
@@ -443,7 +443,7 @@ Public Class TCategoriaArticulo
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 sql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Coincidencia, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Rows are ordered only by category name, so the subcategory rows within one category

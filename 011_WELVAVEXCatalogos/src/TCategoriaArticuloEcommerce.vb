@@ -182,11 +182,11 @@ Public Class TCategoriaArticuloEcommerce
 
             ElseIf Param.TipoFiltro = TParam.ParamFiltro.Nombre Then
 
-                Sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             End If
 
-            Sql.OrdenBy(New TField("A", "Categoria_Nombre"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("A", "Categoria_Nombre"), TipoOrden.Ascendente)
 
             If Sql.Open Then
                 ' A list with no rows still returns True, and callers tell an empty result

@@ -246,7 +246,7 @@ Public Class TCategoriaFavoritos
                 If Param.TipoFiltro = TParam.ID Then
                     .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.NOMBRE Then
-                    .Where(New TField("B", "Categoria_Nombre"), OperadoresFiltros.Inicia, New TConjunto(Param.Nombre))
+                    .Where(New TField("B", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
                 .OrdenBy(New TField("A", "Categoria_Orden"), TipoOrden.Ascendente)
                 If .Open Then
@@ -411,7 +411,7 @@ Public Class TCategoriaFavoritos
                             .SetValue("Categoria_Orden", New TExpOperation(New TField("Categoria_Orden"), OperacionExp.Suma, New TValue(1)))
                             .SetValue("Categoria_Fec_Actualizacion", New TValue(Now))
                             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("Categoria_Orden"), OperadoresFiltros.MayorIgual, New TValue(Categoria_OrdenFinal))
+                            .Where(New TField("Categoria_Orden"), OperadoresFiltros.MayorOIgual, New TValue(Categoria_OrdenFinal))
                             .Where(New TField("Categoria_Orden"), OperadoresFiltros.Menor, New TValue(Categoria_Orden))
                             If .Execute Then
                                 ' After the shift the row that was at N-1 also holds N, so this

@@ -146,10 +146,10 @@ Public Class TCategoriaProveedor
                 Sqlstr.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
                 If Param.TipoFiltro = TParam.Nombre Then
-                    Sqlstr.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    Sqlstr.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
             End If
-            Sqlstr.OrdenBy(New TField("A", "Categoria_Id"), TipoOrden.Ascending)
+            Sqlstr.OrdenBy(New TField("A", "Categoria_Id"), TipoOrden.Ascendente)
             If Sqlstr.Open Then
                 ' List returns True even when no rows match. Callers must check the end-of-data
                 ' flag to see whether anything was found.
@@ -183,10 +183,10 @@ Public Class TCategoriaProveedor
                 Sqlstr.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
                 If Param.TipoFiltro = TParam.Nombre Then
-                    Sqlstr.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    Sqlstr.Where(New TField("A", "Categoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
             End If
-            Sqlstr.OrdenBy(New TField("A", "Categoria_Id"), TipoOrden.Ascending)
+            Sqlstr.OrdenBy(New TField("A", "Categoria_Id"), TipoOrden.Ascendente)
             If Sqlstr.Open Then
                 ' Only Id and Nombre are selected, so Emp_Id in each returned record is left
                 ' unset.

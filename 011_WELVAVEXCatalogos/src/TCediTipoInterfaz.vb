@@ -113,7 +113,7 @@ Public Class TCediTipoInterfaz
             If Param.Id_String <> "" AndAlso Param.Id_String <> "0" Then
                 Sql.Where(New TField("A", "Interfaz_Id"), OperadoresFiltros.Igual, New TValue(Param.Id_String))
             End If
-            Sql.OrdenBy(New TField("A", "Interfaz_Fec_Actualizacion"), TipoOrden.Desc)
+            Sql.OrdenBy(New TField("A", "Interfaz_Fec_Actualizacion"), TipoOrden.Descendente)
             If Sql.Open Then
                 ' Returns True even when no rows match, so callers must check _Eof for emptiness.
                 ' Col is reset rather than loaded, unlike ListKey.

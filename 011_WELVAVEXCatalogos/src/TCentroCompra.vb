@@ -186,7 +186,7 @@ Public Class TCentroCompra : Inherits TManagerTable
 
             If Param.TipoFiltro = TParam.Nombre Then
                 ' Partial match on the name, not equality.
-                select_Q.Where(New TField("A", "CC_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                select_Q.Where(New TField("A", "CC_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
                 If Param.TipoFiltro = TParam.Id Then
                     select_Q.Where(New TField("A", "CC_ID"), OperadoresFiltros.Igual, New TValue(Param.Id))

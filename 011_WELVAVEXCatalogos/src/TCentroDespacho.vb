@@ -186,7 +186,7 @@ Public Class TCentroDespacho
                 ' Any other filter type adds no condition and lists every centre of the company
                 ' and branch.
                 If Param.TipoFiltro = TParam.ParamNombre Then
-                    .Where(New TField("A", "Centro_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Centro_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.ParamId Then
                     .Where(New TField("A", "Centro_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If

@@ -174,7 +174,7 @@ Public Class TChofer
 
             ' Any other TipoFiltro adds no filter, so every driver of the company is listed.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 lObjTQuery.Where(New TField("A", "Chofer_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             End If
@@ -221,7 +221,7 @@ Public Class TChofer
             lObjTQuery.Where(New TField("Emp_Id"), OperadoresFiltros.igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 lObjTQuery.Where(New TField("A", "Chofer_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             End If
@@ -274,7 +274,7 @@ Public Class TChofer
             lObjTQuery.Where(New TField("Suc_Id"), OperadoresFiltros.igual, New TValue(Param.CEDI))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                lObjTQuery.Where(New TField("A", "Chofer_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 lObjTQuery.Where(New TField("A", "Chofer_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
             End If

@@ -300,8 +300,8 @@ Public Class TCliente
             If Not _Cols.Codigo_Interfaz = "0" Then
                 _SQL.SetValue("Codigo_Interfaz", New TValue(_Cols.Codigo_Interfaz))
             End If
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
             If _SQL.Execute Then
                 Return True
             Else
@@ -337,8 +337,8 @@ Public Class TCliente
             _Bitacora.Concepto = Me.GetType.Name
             Dim _SQL As New TDelete(_Transaccion.Conexion)
             _SQL.Table = "Cliente"
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
 
             If _SQL.Execute Then
                 ' The log is written only after the delete succeeded. It runs in a transaction of
@@ -459,11 +459,11 @@ Public Class TCliente
 
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
 
             ' A Cadena_Id of zero or less means the lookup is not restricted by chain.
-            If _Cols.Cadena_Id > 0 Then _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cadena_Id))
+            If _Cols.Cadena_Id > 0 Then _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
 
             If _SQL.Open() Then
                 If _SQL.RowCount > 0 Then
@@ -587,10 +587,10 @@ Public Class TCliente
 
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cliente_Cedula"), OperadoresFiltros._Igual, New TValue(_Cols.Cedula))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cliente_Cedula"), OperadoresFiltros.Igual, New TValue(_Cols.Cedula))
 
-            If _Cols.Cadena_Id > 0 Then _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cadena_Id))
+            If _Cols.Cadena_Id > 0 Then _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
 
             If _SQL.Open() Then
                 If _SQL.RowCount > 0 Then
@@ -709,16 +709,16 @@ Public Class TCliente
 
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(Param.Cadena))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
             ' The wholesale and active filters apply only when asked for. Otherwise the client is
             ' found whatever those flags hold.
             If Param.Verificar_Mayoreo Then
-                _SQL.Where(New TField("Cliente_Mayoreo"), OperadoresFiltros._Igual, New TValue(Param.Cliente_Mayoreo))
+                _SQL.Where(New TField("Cliente_Mayoreo"), OperadoresFiltros.Igual, New TValue(Param.Cliente_Mayoreo))
             End If
             If Param.TipoFiltro = TParam.Cliente_Activo Then
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             End If
 
 
@@ -770,13 +770,13 @@ Public Class TCliente
 
         Try
 
-            Dim _Join As New TJoin(TTipoJoin._Left, "Cadena", "B", True)
-            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TField("A", "Cadena_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
+            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
 
-            Dim _Join_TCli As New TJoin(TTipoJoin._Left, "Tipo_Cliente", "C", True)
-            _Join_TCli.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            _Join_TCli.Where(New TField("C", "Tipo_Id"), OperadoresFiltros._Igual, New TField("A", "Tipo_Id"))
+            Dim _Join_TCli As New TJoin(TTipoJoin.Left, "Tipo_Cliente", "C", True)
+            _Join_TCli.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join_TCli.Where(New TField("C", "Tipo_Id"), OperadoresFiltros.Igual, New TField("A", "Tipo_Id"))
 
             ' The Contado column is "SI" when Cliente_Solo_Efectivo is true and "NO" otherwise.
             Dim _Case As New TCase(New TField("A", "Cliente_Solo_Efectivo"), New TValue("NO"), "Contado")
@@ -800,23 +800,23 @@ Public Class TCliente
             _SQL.From(_Join)
             _SQL.From(_Join_TCli)
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cliente_Nombre_Activo_Cadenas Then
-                _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros._Igual, New TValue(Param.Cadena))
+                _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
                 ' The search text is matched against the trimmed id, name, tax id and registration
                 ' number run together. One search box therefore finds a client by any of them.
-                _SQL.Where(New TField("LTRIM ( RTRIM ( A.Cliente_Id )) + A.Cliente_Nombre + Cliente_Cedula + A.Cliente_Registro "), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("LTRIM ( RTRIM ( A.Cliente_Id )) + A.Cliente_Nombre + Cliente_Cedula + A.Cliente_Registro "), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             End If
             If Param.Verificar_Mayoreo Then
-                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros._Igual, New TValue(Param.Cliente_Mayoreo))
+                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros.Igual, New TValue(Param.Cliente_Mayoreo))
             End If
 
-            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden._Asc)
+            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.Ascendente)
 
             If _SQL.Open() Then
                 _Eof = (_SQL.RowCount <= 0)
@@ -849,9 +849,9 @@ Public Class TCliente
         Try
             Dim _Lista As New List(Of TRegCliente)
 
-            Dim _Join As New TJoin(TTipoJoin._Left, "Cadena", "B", True)
-            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TField("A", "Cadena_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
+            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
 
 
             Dim _Case As New TCase(New TField("A", "Cliente_Solo_Efectivo"), New TValue("NO"), "Contado")
@@ -873,41 +873,41 @@ Public Class TCliente
             _SQL.From(New TFrom("Cliente", "A", True))
             _SQL.From(_Join)
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             ' A Cadena of zero means all chains.
             If Not IsNothing(Param.Cadena) Then
-                If Param.Cadena <> 0 Then _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros._Igual, New TValue(Param.Cadena))
+                If Param.Cadena <> 0 Then _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             End If
 
             If Param.TipoFiltro = TParam.Id Then
-                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cliente_Nombre_Activo_Cadenas Then
                 ' The id is converted to text so it can be joined with the name and matched by one
                 ' LIKE.
-                _SQL.Where(New TField("convert(varchar,A.Cliente_Id) + A.Cliente_Nombre "), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("convert(varchar,A.Cliente_Id) + A.Cliente_Nombre "), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
                 If Not String.IsNullOrEmpty(Param.Cadenas) Then
-                    _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Ini_Con, New TConjunto(Param.Cadenas))
+                    _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Cadenas))
                 End If
             ElseIf Param.TipoFiltro = TParam.Cliente_Tipo Then
-                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Ini_Con, New TConjunto(Param.TipoClientes))
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.TipoClientes))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             ElseIf Param.TipoFiltro = TParam.Cliente_Tipo_Activo_Nombre Then
-                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Ini_Con, New TConjunto(Param.TipoClientes))
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.TipoClientes))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
                 If Not String.IsNullOrEmpty(Param.Nombre) Then
-                    _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                    _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
             End If
 
             If Param.Verificar_Mayoreo Then
-                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros._Igual, New TValue(Param.Cliente_Mayoreo))
+                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros.Igual, New TValue(Param.Cliente_Mayoreo))
             End If
 
-            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden._Asc)
+            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.Ascendente)
 
             If _SQL.Open() Then
 
@@ -973,11 +973,11 @@ Public Class TCliente
             _SQL.From(New TFrom("Cliente", "A", True))
             _SQL.From(New TFrom("Tipo_Cliente", "B", True))
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Igual, New TField("B", "Tipo_Id"))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TField("B", "Tipo_Id"))
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_EmpId))
-            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Igual, New TValue(_ClienteId))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_EmpId))
+            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(_ClienteId))
 
             ' Results stay in _Data only. _Cols is reset, not loaded.
             If _SQL.Open() Then
@@ -1018,14 +1018,14 @@ Public Class TCliente
 
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden._Asc)
+            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.Ascendente)
 
             If _SQL.Open() Then
                 _Eof = (_SQL.RowCount <= 0)
@@ -1058,9 +1058,9 @@ Public Class TCliente
 
         Try
 
-            Dim _Join As New TJoin(TTipoJoin._Left, "Cadena", "B", True)
-            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros._Igual, New TField("A", "Cadena_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
+            _Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
 
             Dim _Case As New TCase(New TField("A", "Cliente_Solo_Efectivo"), New TValue("NO"), "Contado")
             _Case.AddWhen(New TValue(True), New TValue("SI"))
@@ -1079,22 +1079,22 @@ Public Class TCliente
             _SQL.From(New TFrom("Cliente", "A", True))
             _SQL.From(_Join)
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cliente_Nombre_Activo_Cadenas Then
-                _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros._Igual, New TValue(Param.Cadena))
-                _SQL.Where(New TField("convert(varchar,A.Cliente_Id) + A.Cliente_Nombre + Cliente_Cedula "), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
-                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros._Igual, New TValue(Param.Activo))
+                _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+                _SQL.Where(New TField("convert(varchar,A.Cliente_Id) + A.Cliente_Nombre + Cliente_Cedula "), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+                _SQL.Where(New TField("A", "Cliente_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             End If
 
             If Param.Verificar_Mayoreo Then
-                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros._Igual, New TValue(Param.Cliente_Mayoreo))
+                _SQL.Where(New TField("A", "Cliente_Mayoreo"), OperadoresFiltros.Igual, New TValue(Param.Cliente_Mayoreo))
             End If
 
-            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden._Asc)
+            _SQL.OrdenBy(New TField("A", "Cliente_Nombre"), TipoOrden.Ascendente)
 
             If _SQL.Open() Then
                 _MsgError = ""
@@ -1280,9 +1280,9 @@ Public Class TCliente
             _SQL.From(New TFrom("Cliente", "A", True))
 
             ' Same column list as ListKey; Record_Load depends on it.
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cadena_Id))
-            _SQL.Where(New TField("Cliente_Identificacion"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Identificacion))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
+            _SQL.Where(New TField("Cliente_Identificacion"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Identificacion))
 
             If _SQL.Open() Then
                 If _SQL.RowCount > 0 Then
@@ -1328,8 +1328,8 @@ Public Class TCliente
             _SQL.Selected(New TField("A", "CF_Nombre", "Nombre"))
 
             _SQL.From(New TFrom("cliente_frecuente", "A", True))
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            _SQL.OrdenBy(New TField("A", "CF_Nombre"), TipoOrden._Asc)
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _SQL.OrdenBy(New TField("A", "CF_Nombre"), TipoOrden.Ascendente)
 
             If _SQL.Open() Then
                 _Eof = (_SQL.RowCount <= 0)
@@ -1387,13 +1387,13 @@ Public Class TCliente
             _SQL.Selected(New TField("A", "Cliente_Nombre", "Nombre"))
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Rows with Cliente_Id of zero or less are left out.
-            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Mayor, New TValue(0))
+            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Mayor, New TValue(0))
             If Param.Filtro <> String.Empty Then
-                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Ini_Con, New TConjunto(Param.Filtro))
+                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Filtro))
             Else
-                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Mayor, New TValue(Param.Filtro))
+                _SQL.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Mayor, New TValue(Param.Filtro))
             End If
 
             If _SQL.Open() Then
@@ -1428,8 +1428,8 @@ Public Class TCliente
             _SQL.Table = "Cliente"
             _SQL.SetValue("Cliente_Cedula", New TValue(_Cols.Cedula))
 
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Id))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
             If _SQL.Execute Then
                 Return True
             Else
@@ -1456,9 +1456,9 @@ Public Class TCliente
             Dim _SQL As New TQuery(_Transaccion.Conexion)
             _SQL.Selected(New TField("A", "Cliente_Id"))
             _SQL.From(New TFrom("Cliente", "A", True))
-            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(_Cols.Codigo_Interfaz))
-            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros._Diferente, New TField(CStr(_Cols.Cliente_Id)))
+            _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(_Cols.Codigo_Interfaz))
+            _SQL.Where(New TField("Cliente_Id"), OperadoresFiltros.Diferente, New TField(CStr(_Cols.Cliente_Id)))
             If _SQL.Open() Then
                 Return _SQL.RowCount > 0
             Else
@@ -1488,9 +1488,9 @@ Public Class TCliente
 
             _SQL.From(New TFrom("Cliente", "A", True))
 
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Distinto, New TValue(_Cols.Cliente_Id))
-            _SQL.Where(New TField("A", "Cliente_Identificacion"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_Identificacion))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Cliente_Id))
+            _SQL.Where(New TField("A", "Cliente_Identificacion"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Identificacion))
 
             If _SQL.Open() Then
                 _Eof = (_SQL.RowCount <= 0)
@@ -1550,8 +1550,8 @@ Public Class TCliente
 
                 _Sql_Str.From(New TFrom("Monedero_Tarjetas", "A", True))
 
-                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-                _Sql_Str.Where(New TField("A", "MonederoTarj_Id"), OperadoresFiltros._Igual, New TValue(pMonederoTarj_Id))
+                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                _Sql_Str.Where(New TField("A", "MonederoTarj_Id"), OperadoresFiltros.Igual, New TValue(pMonederoTarj_Id))
 
                 If _Sql_Str.Open Then
                     If _Sql_Str.RowCount > 0 Then _Result = CBool(_Sql_Str.Data.Rows(0)("MonederoTarj_Activa"))
@@ -1584,8 +1584,8 @@ Public Class TCliente
 
                 _Sql_Str.From(New TFrom("Monedero_Plan", "A", True))
 
-                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-                _Sql_Str.Where(New TField("A", "Monedero_Id"), OperadoresFiltros._Igual, New TValue(pMonedero_Id))
+                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                _Sql_Str.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, New TValue(pMonedero_Id))
 
                 If _Sql_Str.Open Then
                     If _Sql_Str.RowCount > 0 Then _Result = CBool(_Sql_Str.Data.Rows(0)("Monedero_Activacion_Site"))
@@ -1618,8 +1618,8 @@ Public Class TCliente
 
                 _Sql_Str.From(New TFrom("Monedero_Tarjetas", "A", True))
 
-                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-                _Sql_Str.Where(New TField("A", "MonederoTarj_Id"), OperadoresFiltros._Igual, New TValue(pMonederoTarj_Id))
+                _Sql_Str.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                _Sql_Str.Where(New TField("A", "MonederoTarj_Id"), OperadoresFiltros.Igual, New TValue(pMonederoTarj_Id))
 
                 If _Sql_Str.Open Then
                     If _Sql_Str.RowCount > 0 Then _Result = CInt(_Sql_Str.Data.Rows(0)("Monedero_Id"))
@@ -1762,7 +1762,7 @@ Public Class TCliente
         Dim _SQL As New TQuery(_Transaccion.Conexion)
         _SQL.Selected(New TMax(New TField("A", "Cliente_id"), "Maximo"))
         _SQL.From(New TFrom("Cliente", "A", True))
-        _SQL.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+        _SQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If _SQL.Open Then
             If IsDBNull(_SQL.Data.Rows(0).Item("Maximo")) Then
@@ -1818,21 +1818,21 @@ Public Class TCliente
             _SQL.From(New TFrom("Cliente", "A", True))
             _SQL.From(New TFrom("Sucursal", "S", True))
 
-            _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros._Igual, New TField("S", "Cadena_Id"))
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("S", "Emp_Id"))
-            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _SQL.Where(New TField("S", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_Id))
+            _SQL.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("S", "Cadena_Id"))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            _SQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _SQL.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             ' Numeric text is matched against id or name. Any other text is matched only against
             ' the name.
             If IsNumeric(pValor) Then
-                _SQL.WhereOR(New TField("A", "Cliente_Id"), OperadoresFiltros._Like, New TConjunto(pValor))
-                _SQL.WhereOR(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(pValor))
+                _SQL.WhereOR(New TField("A", "Cliente_Id"), OperadoresFiltros.Parecido, New TConjunto(pValor))
+                _SQL.WhereOR(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor))
             Else
-                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros._Like, New TConjunto(pValor))
+                _SQL.Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor))
             End If
 
 
-            _SQL.OrdenBy("A", "Cliente_Nombre", TipoOrden._Asc)
+            _SQL.OrdenBy("A", "Cliente_Nombre", TipoOrden.Ascendente)
 
             If _SQL.Open() Then
                 _Eof = (_SQL.RowCount <= 0)

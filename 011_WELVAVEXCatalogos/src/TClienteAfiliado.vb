@@ -275,23 +275,23 @@ Public Class TClienteAfiliado
             Else
                 ' With no ID filter, a "not equal" condition is added instead. This excludes
                 ' any row whose Afiliado_Id is 0.
-                PQuery.Where(New TField("A", "Afiliado_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                PQuery.Where(New TField("A", "Afiliado_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
             If Param.CodigoInterno <> "" Then
                 PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), , New TValue(Param.CodigoInterno))
             Else
                 ' With no code filter, the "not equal" condition excludes rows whose code
                 ' equals the compared value.
-                PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), OperadoresFiltros.Distinto, New TValue("''"))
+                PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), OperadoresFiltros.Diferente, New TValue("''"))
             End If
             If Param.Nombre.Trim <> "" Then
                 ' The search text is matched against the ID, internal code and name joined
                 ' together, so a hit in any of them matches. Under SQL Server's default
                 ' settings, a null code or name makes the joined value null, and that row
                 ' never matches.
-                PQuery.Where(New TField("convert(varchar,A.Afiliado_Id) + A.Afiliado_CodigoInterno + A.Afiliado_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                PQuery.Where(New TField("convert(varchar,A.Afiliado_Id) + A.Afiliado_CodigoInterno + A.Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
-                PQuery.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Distinto, New TValue("''"))
+                PQuery.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Diferente, New TValue("''"))
             End If
 
             If PQuery.Open Then
@@ -336,19 +336,19 @@ Public Class TClienteAfiliado
             If Param.Identificacion <> "" Then
                 PQuery.Where(New TField("A", "Afiliado_Id"), , New TValue(Param.Identificacion))
             Else
-                PQuery.Where(New TField("A", "Afiliado_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                PQuery.Where(New TField("A", "Afiliado_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
             If Param.CodigoInterno <> "" Then
                 PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), , New TValue(Param.CodigoInterno))
             Else
-                PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), OperadoresFiltros.Distinto, New TValue("''"))
+                PQuery.Where(New TField("A", "Afiliado_CodigoInterno"), OperadoresFiltros.Diferente, New TValue("''"))
             End If
             If Param.Nombre.Trim <> "" Then
                 ' Must stay identical to the condition in List so that both methods return the
                 ' same rows.
-                PQuery.Where(New TField("convert(varchar,A.Afiliado_Id) + A.Afiliado_CodigoInterno + A.Afiliado_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                PQuery.Where(New TField("convert(varchar,A.Afiliado_Id) + A.Afiliado_CodigoInterno + A.Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
-                PQuery.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Distinto, New TValue("''"))
+                PQuery.Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Diferente, New TValue("''"))
             End If
 
             If PQuery.Open Then

@@ -503,22 +503,22 @@ Public Class TClienteFrecuente
 
             ' Each join descends one category level and repeats the keys of the level above. jC1
             ' to jE1 are added to the query only when the configured depth reaches them.
-            Dim jB1 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.INNER_JOIN, "SubCategoria_Articulo", "B1", True)
+            Dim jB1 As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "B1", True)
             jB1.Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
             jB1.Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
 
-            Dim jC1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria2_Articulo", "C1", True)
+            Dim jC1 As New TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "C1", True)
             jC1.Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
             jC1.Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
             jC1.Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
 
-            Dim jD1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria3_Articulo", "D1", True)
+            Dim jD1 As New TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "D1", True)
             jD1.Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
             jD1.Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
             jD1.Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
             jD1.Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
 
-            Dim jE1 As New TJoin(TTipoJoin.INNER_JOIN, "SubCategoria4_Articulo", "E1", True)
+            Dim jE1 As New TJoin(TTipoJoin.Inner, "SubCategoria4_Articulo", "E1", True)
             jE1.Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
             jE1.Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
             jE1.Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
@@ -529,7 +529,7 @@ Public Class TClienteFrecuente
             ' to that level. For example, with 3 levels Articulo is joined to
             ' SubCategoria2_Articulo (C1) on Emp_Id, Categoria_Id, SubCategoria_Id and
             ' SubCategoria2_Id.
-            Dim j1 As New TJoin(TTipoJoin.INNER_JOIN, "Articulo", "A", True)
+            Dim j1 As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
             Select Case rgenerales.SubNivelesCategoria
                 Case 5
                     j1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id"))
@@ -560,7 +560,7 @@ Public Class TClienteFrecuente
                 j1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
             End If
 
-            Dim JPrv2 As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_x_Proveedor", "B", True)
+            Dim JPrv2 As New TJoin(TTipoJoin.Inner, "Articulo_x_Proveedor", "B", True)
             JPrv2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Item.Selected(New TField("A", "Articulo_Id", "Id"))
@@ -835,8 +835,8 @@ Public Class TClienteFrecuente
         Try
             Dim Item As New TStoreProcedure(Me._Transaccion.Conexion)
             Item.SpName = "CU_Cliente_Frecuente_Reiniciar"
-            Item.Param(New TValue(Me._Cols.Emp_Id), TTipoParamSP.tParam_In)
-            Item.Param(New TValue(Me._Cols.CF_Id), TTipoParamSP.tParam_In)
+            Item.Param(New TValue(Me._Cols.Emp_Id), TTipoParamSP.Input)
+            Item.Param(New TValue(Me._Cols.CF_Id), TTipoParamSP.Input)
 
             If Not Item.Execute Then
                 MENSAJES.Metodos.Save_Msg(Me, Item.MSG_Error, "Reiniciar_Plan")

@@ -87,8 +87,8 @@ Public Class TClienteFrecuenteCanje
             wDelete = New TDelete(_Transaccion.Conexion)
             wDelete.Table = "Cliente_Frecuente_Canje"
 
-            wDelete.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            wDelete.Where(New TField("CF_Id"), OperadoresFiltros._igual, New TValue(_Cols.CF_Id))
+            wDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            wDelete.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CF_Id))
             If wDelete.Execute() Then
                 wRta = True
             Else
@@ -128,10 +128,10 @@ Public Class TClienteFrecuenteCanje
             wQuery.Selected(New TField("A", "Articulo_Canje_Disponible", "Disponible"))
             wQuery.From(New TFrom("Cliente_Frecuente_Canje", "A", True))
             wQuery.From(New TFrom("Articulo_Info", "B", True))
-            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            wQuery.Where(New TField("A", "CF_Id"), OperadoresFiltros._igual, New TValue(Param.Id))
-            wQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            wQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual, New TField("A", "Articulo_Canje_Id"))
+            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            wQuery.Where(New TField("A", "CF_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            wQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            wQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Canje_Id"))
             If wQuery.Open Then
 
                 ' _Eof is True when the offer has no items, and the call still returns True.
@@ -178,18 +178,18 @@ Public Class TClienteFrecuenteCanje
             ' There is no CF_Id or Articulo_Canje_Disponible filter here. Items of every offer of
             ' the company active now are returned, unavailable ones included, and an item in two
             ' active offers appears twice.
-            wQuery.Where(New TField("CF", "Emp_Id"), OperadoresFiltros._igual, New TValue(pCliente.Emp_Id))
+            wQuery.Where(New TField("CF", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Emp_Id))
             ' Both date bounds are inclusive, so an offer counts as active at its first and at its
             ' last moment.
-            wQuery.Where(New TField("CF", "CF_Fecha_Inicial"), OperadoresFiltros._menor_o_igual, New TValue(Now()))
-            wQuery.Where(New TField("CF", "CF_Fecha_Final"), OperadoresFiltros._mayor_o_igual, New TValue(Now()))
-            wQuery.Where(New TField("CFC", "Emp_Id"), OperadoresFiltros._igual, New TField("CF", "Emp_id"))
-            wQuery.Where(New TField("CFC", "CF_Id"), OperadoresFiltros._igual, New TField("CF", "CF_Id"))
-            wQuery.Where(New TField("CFC", "Articulo_Canje_Puntos"), OperadoresFiltros._menor_o_igual, New TValue(pCliente.Punto_Gl_Ganado - pCliente.Punto_Gl_Canjeado))
-            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("CF", "Emp_id"))
-            wQuery.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TField("CFC", "Articulo_Canje_Id"))
+            wQuery.Where(New TField("CF", "CF_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+            wQuery.Where(New TField("CF", "CF_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now()))
+            wQuery.Where(New TField("CFC", "Emp_Id"), OperadoresFiltros.Igual, New TField("CF", "Emp_id"))
+            wQuery.Where(New TField("CFC", "CF_Id"), OperadoresFiltros.Igual, New TField("CF", "CF_Id"))
+            wQuery.Where(New TField("CFC", "Articulo_Canje_Puntos"), OperadoresFiltros.MenorOIgual, New TValue(pCliente.Punto_Gl_Ganado - pCliente.Punto_Gl_Canjeado))
+            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("CF", "Emp_id"))
+            wQuery.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("CFC", "Articulo_Canje_Id"))
 
-            wQuery.OrdenBy("CFC", "Articulo_Canje_Puntos", TipoOrden._ASC)
+            wQuery.OrdenBy("CFC", "Articulo_Canje_Puntos", TipoOrden.Ascendente)
 
             If wQuery.Open Then
                 _Eof = wQuery.RowCount <= 0
@@ -228,18 +228,18 @@ Public Class TClienteFrecuenteCanje
             wQuery.From(New TFrom("Cliente_Frecuente", "CF", True))
             wQuery.From(New TFrom("Cliente_Frecuente_Canje", "CFC", True))
             wQuery.From(New TFrom("Articulo_Info", "A", True))
-            wQuery.Where(New TField("CF", "Emp_Id"), OperadoresFiltros._igual, New TValue(pCliente.Emp_Id))
-            wQuery.Where(New TField("CF", "Cf_Id"), OperadoresFiltros._igual, New TValue(pCliente.CF_Id))
-            wQuery.Where(New TField("CF", "CF_Fecha_Inicial"), OperadoresFiltros._menor_o_igual, New TValue(Now()))
-            wQuery.Where(New TField("CF", "CF_Fecha_Final"), OperadoresFiltros._mayor_o_igual, New TValue(Now()))
-            wQuery.Where(New TField("CFC", "Emp_Id"), OperadoresFiltros._igual, New TField("CF", "Emp_id"))
-            wQuery.Where(New TField("CFC", "CF_Id"), OperadoresFiltros._igual, New TField("CF", "CF_Id"))
-            wQuery.Where(New TField("CFC", "Articulo_Canje_Puntos"), OperadoresFiltros._menor_o_igual, New TValue(pCliente.Tarjeta_Punto_Gl_Ganado - pCliente.Tarjeta_Punto_Gl_Canjeado))
-            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("CF", "Emp_id"))
-            wQuery.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TField("CFC", "Articulo_Canje_Id"))
-            wQuery.Where(New TField("CFC", "Articulo_Canje_Disponible"), OperadoresFiltros._igual, New TValue(1))
+            wQuery.Where(New TField("CF", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Emp_Id))
+            wQuery.Where(New TField("CF", "Cf_Id"), OperadoresFiltros.Igual, New TValue(pCliente.CF_Id))
+            wQuery.Where(New TField("CF", "CF_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+            wQuery.Where(New TField("CF", "CF_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now()))
+            wQuery.Where(New TField("CFC", "Emp_Id"), OperadoresFiltros.Igual, New TField("CF", "Emp_id"))
+            wQuery.Where(New TField("CFC", "CF_Id"), OperadoresFiltros.Igual, New TField("CF", "CF_Id"))
+            wQuery.Where(New TField("CFC", "Articulo_Canje_Puntos"), OperadoresFiltros.MenorOIgual, New TValue(pCliente.Tarjeta_Punto_Gl_Ganado - pCliente.Tarjeta_Punto_Gl_Canjeado))
+            wQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("CF", "Emp_id"))
+            wQuery.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("CFC", "Articulo_Canje_Id"))
+            wQuery.Where(New TField("CFC", "Articulo_Canje_Disponible"), OperadoresFiltros.Igual, New TValue(1))
 
-            wQuery.OrdenBy("CFC", "Articulo_Canje_Puntos", TipoOrden._ASC)
+            wQuery.OrdenBy("CFC", "Articulo_Canje_Puntos", TipoOrden.Ascendente)
 
             If wQuery.Open Then
                 _Eof = wQuery.RowCount <= 0
@@ -345,8 +345,8 @@ Public Class TClienteFrecuenteCanje
 
 
             wUpdate.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros._igual, New TValue(_Cols.CF_Id))
+            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CF_Id))
 
             If wUpdate.Execute() Then
                 wRta = True
@@ -373,8 +373,8 @@ Public Class TClienteFrecuenteCanje
 
 
             wUpdate.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros._igual, New TValue(_Cols.CF_Id))
+            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CF_Id))
 
             If wUpdate.Execute() Then
                 wRta = True
@@ -402,8 +402,8 @@ Public Class TClienteFrecuenteCanje
 
 
             wUpdate.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros._igual, New TValue(_Cols.CF_Id))
+            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CF_Id))
 
             If wUpdate.Execute() Then
                 wRta = True
@@ -432,8 +432,8 @@ Public Class TClienteFrecuenteCanje
 
 
             wUpdate.SetValue("CF_Fec_Actualizacion", New TValue(pFecha_Act))
-            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._igual, New TValue(_Cols.Emp_Id))
-            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros._igual, New TValue(_Cols.CF_Id))
+            wUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            wUpdate.Where(New TField("CF_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CF_Id))
 
             If wUpdate.Execute() Then
                 wRta = True

@@ -226,7 +226,7 @@ Public Class TClienteXArticulo
             If Param.Identificacion <> "" Then
                 Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Identificacion))
             Else
-                Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Como, New TValue("''"))
+                Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue("''"))
             End If
 
             If Q.Open Then
@@ -274,7 +274,7 @@ Public Class TClienteXArticulo
             If Param.Identificacion <> "" Then
                 Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Identificacion))
             Else
-                Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Como, New TValue("''"))
+                Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue("''"))
             End If
 
             If Q.Open Then

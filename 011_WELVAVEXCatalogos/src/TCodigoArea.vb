@@ -268,7 +268,7 @@ Public Class TCodigoArea : Inherits TManagerTable
             If (Param.TipoFiltro = TParam.ByID) Then
                .Where(New TField("A", "Codigo_Id"), , (New TValue(Param.Id)))
             ElseIf (Param.TipoFiltro = TParam.ByNombre) Then
-               .Where(New TField("A", "Codigo_Nombre_Pais"), OperadoresFiltros.Like, (New TConjunto(Param.Nombre)))
+               .Where(New TField("A", "Codigo_Nombre_Pais"), OperadoresFiltros.Parecido, (New TConjunto(Param.Nombre)))
             End If
 
             .OrdenBy(New TField("A", "Codigo_Id"), TipoOrden.Ascendente)

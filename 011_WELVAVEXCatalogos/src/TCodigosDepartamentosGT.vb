@@ -38,7 +38,7 @@ Public Class TCodigosDepartamentosGT
             ' Only departments whose municipality count is at least pMunic match, so True means
             ' the department exists with that many or more; e.g. pMunic 5 matches a count of 5 or
             ' 12.
-            Query.Where(New TField("Dpto_CantMunicipios"), OperadoresFiltros.IsEqualorSup, New TValue(pMunic))
+            Query.Where(New TField("Dpto_CantMunicipios"), OperadoresFiltros.MayorOIgual, New TValue(pMunic))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then

@@ -240,7 +240,7 @@ Public Class TColaDocumentos
             If pTipo2 = 0 Then
                 .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipo))
             Else
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Entre, New TConjunto(pTipo.ToString + "," + pTipo2.ToString))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(pTipo.ToString + "," + pTipo2.ToString))
             End If
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             .Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja))
@@ -324,7 +324,7 @@ Public Class TColaDocumentos
             If pTipo2 = 0 Then
                 .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipo))
             Else
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Entre, New TConjunto(pTipo.ToString + "," + pTipo2.ToString))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(pTipo.ToString + "," + pTipo2.ToString))
             End If
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             .Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja))
@@ -458,11 +458,11 @@ Public Class TColaDocumentos
     ''' Impuesto_Tipo 0 are joined.
     ''' </summary>
     Private Sub Consultar_Impuestos_Factura(ByRef pQuery As TQuery, ByVal pTabla As String, ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pCaja As Integer, ByVal pTipo As Integer, ByVal pFactura As Integer, ByVal pCadena As Integer)
-        Dim ImpInc As New TExpOperation(New TField("F", "impuesto_Porc"), OperacionExp.Division, New TValue(100))
-        Dim Subtotal As New TExpOperation(New TField("F", "Impuesto_Precio"), OperacionExp.Producto, ImpInc)
+        Dim ImpInc As New TExpOperation(New TField("F", "impuesto_Porc"), OperacionExp.Div, New TValue(100))
+        Dim Subtotal As New TExpOperation(New TField("F", "Impuesto_Precio"), OperacionExp.Mult, ImpInc)
         ' Monto is Impuesto_Cant times Impuesto_Precio times impuesto_Porc / 100. For example, 2
         ' units at 50 with 13 percent give 13.
-        Dim Monto As New TExpOperation(New TField("F", "Impuesto_Cant"), OperacionExp.Producto, Subtotal, "Monto")
+        Dim Monto As New TExpOperation(New TField("F", "Impuesto_Cant"), OperacionExp.Mult, Subtotal, "Monto")
 
         ' Column count, order and the "Monto" alias match Consultar_Impuestos_Servicios, which the
         ' union in Llenar_Impuestos relies on.

@@ -176,7 +176,7 @@ Public Class TComision
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Comision_Nombre"), Opera.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Comision_Nombre"), Opera.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Success with zero rows still returns True, and Eof reports the empty result. Col is
@@ -210,7 +210,7 @@ Public Class TComision
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Comision_Nombre"), Opera.Contiene, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Comision_Nombre"), Opera.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Only Id and Nombre are filled in the returned records. An empty match gives an empty
@@ -236,11 +236,11 @@ Public Class TComision
             ' must match the stored procedure. Set Emp_Id and Comision_Id in Col before calling.
             Dim Sp As New WELVAVEX.AccesoDatos.TStoreProcedure(Me._Transaccion.Conexion)
             Sp.SpName = "Comi_Comisiones_Calcular"
-            Sp.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.TInput)
-            Sp.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Comision_Id), WELVAVEX.AccesoDatos.TTipoParamSP.TInput)
-            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pDesde), WELVAVEX.AccesoDatos.TTipoParamSP.TInput)
-            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pHasta), WELVAVEX.AccesoDatos.TTipoParamSP.TInput)
-            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pUsuario_id), WELVAVEX.AccesoDatos.TTipoParamSP.TInput)
+            Sp.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            Sp.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Comision_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pDesde), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pHasta), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            Sp.Param(New WELVAVEX.AccesoDatos.TValue(pUsuario_id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
             If Not Sp.Execute Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Sp.MSG_Error, "CalcularComisiones")
                 _MsgError = Sp.MSG_Error

@@ -275,7 +275,7 @@ Public Class TComision_Encabezado
             If Param.TipoFiltro = TParam.Id Then
                 objQuery.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                objQuery.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                objQuery.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If objQuery.Open Then
@@ -406,7 +406,7 @@ Public Class TComision_Encabezado
             If Param.TipoFiltro = TParam.Id Then
                 objQuery.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                objQuery.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                objQuery.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If objQuery.Open Then

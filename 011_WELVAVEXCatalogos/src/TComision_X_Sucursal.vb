@@ -88,10 +88,10 @@ Public Class TComision_X_Sucursal
             upd.SetValue("Comision_Rango_Maximo", New TValue(_Cols.Maximo))
             upd.SetValue("Porcentaje", New TValue(_Cols.Porcentaje))
             upd.SetValue("Comision_Fec_Actualizacion", New TValue(Now))
-            upd.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            upd.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            upd.Where(New TField("Comision_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Comision_Id))
-            upd.Where(New TField("Comision_Rango_Minimo"), OperadoresFiltros.opIgual, New TValue(_Cols.Minimo))
+            upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            upd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            upd.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+            upd.Where(New TField("Comision_Rango_Minimo"), OperadoresFiltros.Igual, New TValue(_Cols.Minimo))
         
             If upd.Execute() = True Then
                 Return True
@@ -113,10 +113,10 @@ Public Class TComision_X_Sucursal
         Try
             Dim del As New TDelete(_Transaccion.Conexion)
             del.Table = "COMI_Comision_X_Sucursal"
-            del.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            del.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            del.Where(New TField("Comision_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Comision_Id))
-            del.Where(New TField("Comision_Rango_Minimo"), OperadoresFiltros.opIgual, New TValue(_Cols.Minimo))
+            del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            del.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+            del.Where(New TField("Comision_Rango_Minimo"), OperadoresFiltros.Igual, New TValue(_Cols.Minimo))
 
             If del.Execute() = True Then
                 Return True
@@ -147,10 +147,10 @@ Public Class TComision_X_Sucursal
             qry.Selected(New TField("A", "Porcentaje"))
 
             qry.From(New TFrom("COMI_Comision_X_Sucursal", "A", True))
-            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Comision_Id))
-            qry.Where(New TField("A", "Comision_Rango_Minimo"), OperadoresFiltros.opIgual, New TValue(_Cols.Minimo))
+            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+            qry.Where(New TField("A", "Comision_Rango_Minimo"), OperadoresFiltros.Igual, New TValue(_Cols.Minimo))
 
             If qry.Open = True Then
                 If qry.RowCount > 0 Then
@@ -181,8 +181,8 @@ Public Class TComision_X_Sucursal
     Public Overrides Function List(Param As ParamFilter) As Boolean
 
         Try
-            Dim ffrom As New TJoin(TTipoJoin.IzqIzq, "COMI_Comision", "B", True)
-            ffrom.Where(New TField("B", "Comision_Id"), OperadoresFiltros.opIgual, New TField("A", "Comision_Id"))
+            Dim ffrom As New TJoin(TTipoJoin.Left, "COMI_Comision", "B", True)
+            ffrom.Where(New TField("B", "Comision_Id"), OperadoresFiltros.Igual, New TField("A", "Comision_Id"))
 
             Dim qry As New TQuery(_Transaccion.Conexion)
             qry.Selected(New TField("A", "Emp_Id"))
@@ -195,9 +195,9 @@ Public Class TComision_X_Sucursal
 
             qry.From(New TFrom("COMI_Comision_X_Sucursal", "A", True))
             qry.From(ffrom)
-            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
-            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.opIgual, New TValue(Param.Comision))
+            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Comision))
 
 
             If qry.Open = True Then
@@ -281,9 +281,9 @@ Public Class TComision_X_Sucursal
             qry.Selected(New TField("A", "Porcentaje"))
 
             qry.From(New TFrom("COMI_Comision_X_Sucursal", "A", True))
-            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
-            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.opIgual, New TValue(Param.Comision))
+            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            qry.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Comision))
 
             If qry.Open = True Then
                 ListSql = (From A In qry.Data.Rows Select _
@@ -329,9 +329,9 @@ Public Class TComision_X_Sucursal
         Try
             Dim del As New TDelete(_Transaccion.Conexion)
             del.Table = "COMI_Comision_X_Sucursal"
-            del.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            del.Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            del.Where(New TField("Comision_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Comision_Id))
+            del.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            del.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            del.Where(New TField("Comision_id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
 
             If del.Execute() = True Then
                 Return True

@@ -84,10 +84,10 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 .SetValue("Porcentaje_Contado", New TValue(_Cols.Contado))
                 .SetValue("Porcentaje_Credito", New TValue(_Cols.Credito))
                 .SetValue("Vendedor_Fec_Actualizacion", New TValue(Now))
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Comision_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Comision_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Vendedor_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Vendedor_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
                 If .Execute Then
                     Return True
                 Else
@@ -112,10 +112,10 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
             Dim Del As New TDelete(_Transaccion.Conexion)
             With Del
                 .Table = "COMI_Comision_X_Vendedor"
-                .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Comision_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Comision_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Vendedor_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Vendedor_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
                 If .Execute Then
                     Return True
                 Else
@@ -146,10 +146,10 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 .Selected(New TField("A", "Porcentaje_Contado"))
                 .Selected(New TField("A", "Porcentaje_Credito"))
                 .From(New TFrom("COMI_Comision_X_Vendedor", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Comision_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-                .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Vendedor_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
                 If .Open Then
                     If .RowCount > 0 Then
                         _Eof = False
@@ -183,12 +183,12 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
     Public Overrides Function List(Param As ParamFilter) As Boolean
         Try
             Dim Join As New TJoin(TTipoJoin.Left, "COMI_Comision", "B", True)
-            Join.Where(New TField("B", "Comision_Id"), OperadoresFiltros.Equal, New TField("A", "Comision_Id"))
-            Join.Where(New TField("B", "Emp_id"), OperadoresFiltros.Equal, New TField("A", "Emp_id"))
+            Join.Where(New TField("B", "Comision_Id"), OperadoresFiltros.Igual, New TField("A", "Comision_Id"))
+            Join.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
 
             Dim Join2 As New TJoin(TTipoJoin.Left, "Vendedor", "C", True)
-            Join2.Where(New TField("C", "Vendedor_Id"), OperadoresFiltros.Equal, New TField("A", "Vendedor_Id"))
-            Join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Equal, New TField("A", "Emp_Id"))
+            Join2.Where(New TField("C", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("A", "Vendedor_Id"))
+            Join2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
             Dim Qry As New TQuery(_Transaccion.Conexion)
             With Qry
@@ -205,9 +205,9 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 .From(Join)
                 .From(Join2)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Equal, New TValue(Param.Comision))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Comision))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)
@@ -294,9 +294,9 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
                 .Selected(New TField("A", "Porcentaje_Contado"))
                 .Selected(New TField("A", "Porcentaje_Credito"))
                 .From(New TFrom("COMI_Comision_X_Vendedor", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Equal, New TValue(Param.Comision))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                .Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Comision))
                 If .Open Then
                     resultado = .Data.Rows.Cast(Of Object).Select(Function(A) New TRegComision_X_Vendedor With {
                         .Comision_Id = A("Comision_Id"),
@@ -347,9 +347,9 @@ Public Class TComision_X_Vendedor : Inherits TManagerTable
             Dim del As New TDelete(_Transaccion.Conexion)
             With del
                 .Table = "COMI_Comision_X_Vendedor"
-                .Where(New TField("Emp_id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Suc_id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Comision_id"), OperadoresFiltros.Equal, New TValue(_Cols.Comision_Id))
+                .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Comision_id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
 
                 If .Execute() Then
                     Return True

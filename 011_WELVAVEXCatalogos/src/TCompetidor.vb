@@ -161,7 +161,7 @@ Public Class TCompetidor
 
             ' Any other filter type lists all competitors of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Competidor_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Competidor_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Consulta.Where(New TField("A", "Competidor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -203,7 +203,7 @@ Public Class TCompetidor
 
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Competidor_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Competidor_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Consulta.Where(New TField("A", "Competidor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

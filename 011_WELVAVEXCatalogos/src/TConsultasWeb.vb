@@ -171,7 +171,7 @@ Partial Public Class TSucursal
         q.Selected(New TField("A", "Nivel4_Id"))
         q.From(New TFrom("Sucursal", "A", True))
         q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
-        q.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascending)
+        q.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
         Return Cargar(Me, q, _Data, _MsgError, "ObtenerSucursalesLocalizacion")
     End Function
 End Class
@@ -183,7 +183,7 @@ Partial Public Class TEmpresa
         q.Selected(New TField("A", "Emp_Id"))
         q.Selected(New TField("A", "Emp_Nombre"))
         q.From(New TFrom("Empresa", "A", True))
-        q.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascending)
+        q.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
         Return Cargar(Me, q, _Data, _MsgError, "Empresa_List_Localizacion_x_Rol")
     End Function
 End Class
@@ -195,7 +195,7 @@ Partial Public Class TCadena
         q.Selected(New TField("A", "Cadena_Id"))
         q.Selected(New TField("A", "Cadena_Nombre"))
         q.From(New TFrom("Cadena", "A", True))
-        q.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascending)
+        q.OrdenBy(New TField("A", "Cadena_Nombre"), TipoOrden.Ascendente)
         Return Cargar(Me, q, _Data, _MsgError, "ObtenerCadenasLocalizacion_x_Rol")
     End Function
 

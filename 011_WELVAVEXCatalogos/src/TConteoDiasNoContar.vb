@@ -154,7 +154,7 @@ Public Class TConteoDiasNoContar
             With Sql
                 ' Day and month are cast to text and joined by a dash, so day 5 of month 3 gives
                 ' Id "5-3".
-                .Selected(New TConcat(New TCast(New TField("A", "NoCont_Dia"), TypeField.Caracter), New TCast(New TField("A", "NoCont_Mes"), TypeField.Caracter), "Id", "-"))
+                .Selected(New TConcat(New TCast(New TField("A", "NoCont_Dia"), TypeField.Varchar), New TCast(New TField("A", "NoCont_Mes"), TypeField.Varchar), "Id", "-"))
                 .Selected(New TField("A", "NoCont_Dia", "Día"))
                 .Selected(Mes)
                 .From(New TFrom("Inv_Conteo_DiasNoContar", "A", True))
@@ -163,7 +163,7 @@ Public Class TConteoDiasNoContar
                 If Param.TipoFiltro = TParam.Nombre Then
                     ' The Nombre filter is compared with the month number after a decimal cast, so
                     ' it must hold numeric text: "3" selects the March rows.
-                    .Where(New TField("NoCont_Mes"), OperadoresFiltros.Igual, New TCast(New TValue(Param.Nombre), TypeField.Decimal))
+                    .Where(New TField("NoCont_Mes"), OperadoresFiltros.Igual, New TCast(New TValue(Param.Nombre), TypeField.Float))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     ' The Id filter matches the day, not the composite Id column: Id 5 returns day
                     ' 5 of every month.

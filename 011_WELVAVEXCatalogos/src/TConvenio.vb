@@ -111,7 +111,7 @@ Public Class TConvenio
 
             ' The update matches on Convenio_Id alone. Emp_Id and Usuario_Id are not in the SET
             ' list, so they keep the values written by Insert.
-            _Update.Where(New TField("Convenio_Id"), OperadoresFiltros.uno_a_uno, New TValue(Me._Cols.Id))
+            _Update.Where(New TField("Convenio_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Id))
             'Ejecutamos la transaccion
             If _Update.Execute Then
                 Return True
@@ -133,8 +133,8 @@ Public Class TConvenio
             _Delete.Table = "Convenio"
             ' The delete matches on both company and id, so it removes the row only when it
             ' belongs to Col.Emp_Id.
-            _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.uno_a_uno, New TValue(Me._Cols.Emp_Id))
-            _Delete.Where(New TField("Convenio_Id"), OperadoresFiltros.uno_a_uno, New TValue(Me._Cols.Id))
+            _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            _Delete.Where(New TField("Convenio_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Id))
             'Ejecutamos la transaccion
             If _Delete.Execute Then
                 Return True
@@ -178,8 +178,8 @@ Public Class TConvenio
             _Query.From(New TFrom("Convenio", "A", True))
             ' Both Col.Id and Col.Emp_Id must be set before calling. The row is loaded only when
             ' the agreement belongs to that company.
-            _Query.Where(New TField("Convenio_Id"), OperadoresFiltros.uno_a_uno, New TValue(Me._Cols.Id))
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.uno_a_uno, New TValue(Me._Cols.Emp_Id))
+            _Query.Where(New TField("Convenio_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Id))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
 
             If _Query.Open Then
                 ' When no row matches, Eof is set, Col is reset to its initial values and the
@@ -239,18 +239,18 @@ Public Class TConvenio
             _Query.Selected(New TField("A", "Convenio_Requiere_Articulo"))
             _Query.Selected(New TField("A", "Convenio_Copago_Desc_Financiero"))
             _Query.From(New TFrom("Convenio", "A", True))
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.uno_a_uno, New TValue(Param.Empresa))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             ' Any other TipoFiltro leaves only the company filter, which lists every agreement of
             ' that company.
             If Param.TipoFiltro = TParam.Filter_Nombre Then
-                _Query.Where(New TField("A", "Convenio_Nombre"), OperadoresFiltros.como, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Convenio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Filter_Id Then
-                _Query.Where(New TField("A", "Convenio_Id"), OperadoresFiltros.uno_a_uno, New TValue(Param.Id))
+                _Query.Where(New TField("A", "Convenio_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
             ' Rows come ordered by name in every filter mode.
-            _Query.OrdenBy(New TField("A", "Convenio_Nombre"), TipoOrden.Asc)
+            _Query.OrdenBy(New TField("A", "Convenio_Nombre"), TipoOrden.Ascendente)
             If _Query.Open Then
                 ' List returns True even when no rows match. Eof is the signal for an empty
                 ' result.
@@ -307,34 +307,34 @@ Public Class TConvenio
 
 
             _Query.From(New TFrom("Convenio", "A", True))
-            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.uno_a_uno, New TValue(Param.Empresa))
+            _Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Filter_Nombre Then
-                _Query.Where(New TField("A", "Convenio_Nombre"), OperadoresFiltros.como, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Convenio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Filter_Id Then
-                _Query.Where(New TField("A", "Convenio_Id"), OperadoresFiltros.uno_a_uno, New TValue(Param.Id))
+                _Query.Where(New TField("A", "Convenio_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Filter_ConvenioPorNombre Then
 
                 ' Matches the search text against the id and name joined together, so one text box
                 ' can find an agreement by either. Id 12 with name "Salud" is compared as
                 ' "12Salud". Only active agreements inside their date window pass this filter.
-                _Query.Where(New TField("convert(varchar,A.Convenio_Id) + A.Convenio_Nombre"), OperadoresFiltros.como, New TConjunto(Param.Nombre))
-                _Query.Where(New TField("A", "Convenio_Activo"), OperadoresFiltros.uno_a_uno, New TValue(True))
+                _Query.Where(New TField("convert(varchar,A.Convenio_Id) + A.Convenio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Convenio_Activo"), OperadoresFiltros.Igual, New TValue(True))
                 ' The validity window uses the database server clock (getdate()), while Insert and
                 ' Modify stamp Convenio_Fec_Actualizacion with the client clock (Now()).
-                _Query.Where(New TField("A", "Convenio_Fecha_Inicia"), OperadoresFiltros.menor_igual_que, New TField("", "getdate()"))
+                _Query.Where(New TField("A", "Convenio_Fecha_Inicia"), OperadoresFiltros.MenorOIgual, New TField("", "getdate()"))
                 ' Adding one day to the end date keeps the agreement valid through all of its last
                 ' day. If Fecha_Finaliza is day D at midnight, D+1 stays greater than getdate()
                 ' until midnight at the start of the next day.
-                _Query.Where(New TField("A", "Convenio_Fecha_Finaliza+1"), OperadoresFiltros.mayor_que, New TField("", "getdate()"))
+                _Query.Where(New TField("A", "Convenio_Fecha_Finaliza+1"), OperadoresFiltros.Mayor, New TField("", "getdate()"))
 
             ElseIf Param.TipoFiltro = TParam.Rep_Convenio Then
-                _Query.Where(New TField("A", "Convenio_Activo"), OperadoresFiltros.uno_a_uno, New TValue(True))
-                _Query.Where(New TField("A", "Convenio_Fecha_Inicia"), OperadoresFiltros.menor_igual_que, New TField("", "getdate()"))
-                _Query.Where(New TField("A", "Convenio_Fecha_Finaliza+1"), OperadoresFiltros.mayor_que, New TField("", "getdate()"))
+                _Query.Where(New TField("A", "Convenio_Activo"), OperadoresFiltros.Igual, New TValue(True))
+                _Query.Where(New TField("A", "Convenio_Fecha_Inicia"), OperadoresFiltros.MenorOIgual, New TField("", "getdate()"))
+                _Query.Where(New TField("A", "Convenio_Fecha_Finaliza+1"), OperadoresFiltros.Mayor, New TField("", "getdate()"))
             End If
 
-            _Query.OrdenBy(New TField("A", "Convenio_Nombre"), TipoOrden.Asc)
+            _Query.OrdenBy(New TField("A", "Convenio_Nombre"), TipoOrden.Ascendente)
             If _Query.Open Then
 
                 ' Builds one TRegConvenio per row. With no rows this gives an empty list, not

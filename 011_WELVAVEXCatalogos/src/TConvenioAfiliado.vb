@@ -206,7 +206,7 @@ Public Class TConvenioAfiliado
                 ' A TipoFiltro other than Nombre or Id adds no filter, so every member of
                 ' every agreement is listed.
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Convenio_Afiliado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
@@ -316,13 +316,13 @@ Public Class TConvenioAfiliado
                 .From(New TFrom("Convenio_Afiliado", "A", True))
                 .Where(New TField("A", "Convenio_Id"), OperadoresFiltros.Igual, New TValue(Param.Consecutivo))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Igual, New TValue(Param.Identificacion))
                 ElseIf Param.TipoFiltro = TParam.Nombre_Carne Then
                     ' Matches against name and card number joined together, so one search text
                     ' can find a member by either.
-                    .Where(New TField("A.Afiliado_Nombre + Afiliado_Numero_Carne"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A.Afiliado_Nombre + Afiliado_Numero_Carne"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New TField("A", "Afiliado_Nombre"))
@@ -375,9 +375,9 @@ Public Class TConvenioAfiliado
                 .From(New TFrom("Convenio_Afiliado", "A", True))
                 .Where(New TField("A", "Convenio_Id"), OperadoresFiltros.Igual, New TValue(Param.Consecutivo))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Afiliado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
-                    .Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Semejante, New TConjunto(Param.Identificacion))
+                    .Where(New TField("A", "Afiliado_Identificacion"), OperadoresFiltros.Parecido, New TConjunto(Param.Identificacion))
                 ElseIf Param.TipoFiltro = TParam.Nombre_Carne Then
                     .Where(New TField("A.Afiliado_Numero_Carne"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
                 End If

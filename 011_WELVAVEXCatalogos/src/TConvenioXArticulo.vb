@@ -151,7 +151,7 @@ Public Class TConvenioXArticulo
                 ' A TipoFiltro other than Nombre or Id adds no condition, so every link is
                 ' returned.
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(Param.Articulo))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Convenio_x_Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
@@ -194,9 +194,9 @@ Public Class TConvenioXArticulo
                 .From(New TFrom("Convenio_x_Articulo", "A", True))
                 .Where(New TField("A", "Convenio_Id"), OperadoresFiltros.Igual, New TConjunto(CStr(Param.Id)))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Like, New TValue(Param.Nombre))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue(Param.Nombre))
                 End If
                 .OrdenBy(New TField("A", "Articulo_Id"))
                 If .Open Then

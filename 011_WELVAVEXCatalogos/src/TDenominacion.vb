@@ -153,7 +153,7 @@ Public Class TDenominacion
             If Param.TipoFiltro = TParam.Id Then
                 sSql.Where(New TField("A", "Denominacion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sSql.Where(New TField("A", "Denominacion_Valor"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                sSql.Where(New TField("A", "Denominacion_Valor"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If sSql.Open Then
                 _Eof = sSql.RowCount <= 0
@@ -188,7 +188,7 @@ Public Class TDenominacion
             If Param.TipoFiltro = TParam.Id Then
                 sSql.Where(New TField("A", "Denominacion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sSql.Where(New TField("A", "Denominacion_Valor"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                sSql.Where(New TField("A", "Denominacion_Valor"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If sSql.Open Then
                 ' The Id and Nombre keys must match the aliases selected above.

@@ -178,12 +178,12 @@ Public Class TDepartamento
                 ' TParam.Filtro matches the name with Like, and TParam.Id matches one id. Any
                 ' other filter type returns every department of the company.
                 If Param.TipoFiltro = TParam.Filtro Then
-                    .Where(New TField("Depto_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("Depto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("Depto_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
 
-                .OrdenBy(New TField("A", "Depto_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "Depto_Nombre"), TipoOrden.Ascendente)
             End With
             If Resultado.Open Then
                 _Eof = (Resultado.RowCount <= 0)
@@ -221,11 +221,11 @@ Public Class TDepartamento
                 .From(New TFrom("Departamento", "A", True))
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Param.TipoFiltro = TParam.Filtro Then
-                    .Where(New TField("Depto_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("Depto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("Depto_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
-                .OrdenBy(New TField("A", "Depto_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "Depto_Nombre"), TipoOrden.Ascendente)
             End With
             If (Resultado.Open) Then
                 If (Resultado.RowCount > 0) Then

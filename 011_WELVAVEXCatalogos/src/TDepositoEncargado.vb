@@ -178,7 +178,7 @@ Public Class TDepositoEncargado
             Sel.From(New TFrom("Deposito_Encargado", "A", True))
             Sel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sel.Where(New TField("A", "Encargado_Nombre"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                Sel.Where(New TField("A", "Encargado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sel.Where(New TField("A", "Encargado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Todos Then
@@ -227,7 +227,7 @@ Public Class TDepositoEncargado
             Sel.From(New TFrom("Deposito_Encargado", "A", True))
             Sel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sel.Where(New TField("A", "Encargado_Nombre"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                Sel.Where(New TField("A", "Encargado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sel.Where(New TField("A", "Encargado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Todos Then

@@ -273,7 +273,7 @@ Public Class TDescuento
                     SQL.Where(New TField("A", "Descuento_Id"), New TValue(Param.Id))
                 Case Is = TParam.Nombre
                     SQL.Where(New TField("A", "Descuento_Nombre"), _
-                              OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                              OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End Select
 
             If SQL.Open Then
@@ -321,7 +321,7 @@ Public Class TDescuento
                     SQL.Where(New TField("A", "Descuento_Id"), New TValue(Param.Id))
                 Case Is = TParam.Nombre
                     SQL.Where(New TField("A", "Descuento_Nombre"), _
-                              OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                              OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End Select
 
             If SQL.Open Then
@@ -648,7 +648,7 @@ Public Class TDescuento
             SQL.Selected(New TField("A", "Descuento_Nombre", "Nombre"))
             SQL.From(New TFrom("Descuento_Venta", "A", True))
             SQL.Where(New TField("A", "Emp_Id"), New TValue(Param.Empresa))
-            SQL.OrdenBy("A", "Tipo_Id", TipoOrden.Asc)
+            SQL.OrdenBy("A", "Tipo_Id", TipoOrden.Ascendente)
 
             If SQL.Open Then
                 If SQL.RowCount <= 0 Then
@@ -686,10 +686,10 @@ Public Class TDescuento
 
             Store.ResultData = True
             Store.SpName = "Inv_Articulo_Sin_Movimiento"
-            Store.Param(New TValue(pDatos.Emp_Id), TTipoParamSP.Entrada)
-            Store.Param(New TValue(pDatos.Dias_Antig), TTipoParamSP.Entrada)
-            Store.Param(New TValue(pDatos.Porc_Venta), TTipoParamSP.Entrada)
-            Store.Param(New TConjuntoString(pDatos.Sucursales), TTipoParamSP.Entrada)
+            Store.Param(New TValue(pDatos.Emp_Id), TTipoParamSP.Input)
+            Store.Param(New TValue(pDatos.Dias_Antig), TTipoParamSP.Input)
+            Store.Param(New TValue(pDatos.Porc_Venta), TTipoParamSP.Input)
+            Store.Param(New TConjuntoString(pDatos.Sucursales), TTipoParamSP.Input)
 
             If Store.Execute Then
                 ' Unlike the List methods, this does not call Clear, so the result is appended
@@ -1128,17 +1128,17 @@ Public Class TDescuento
                 SQL.Where(New TField("A", "Emp_Id"), New TValue(Param.Empresa))
                 If Param.Casas <> "Todas" Then
                     SQL.Where(New TField("A", "Casa_Id"), _
-                        OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Casas))
+                        OperadoresFiltros.En, New TConjunto(Param.Casas))
                 End If
                 If Param.Marcas <> "Todas" Then
                     SQL.Where(New TField("A", "Marca_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Marcas))
+                            OperadoresFiltros.En, New TConjunto(Param.Marcas))
                 End If
                 If Param.Categorias <> "Todas" Then
                     SQL.Where(New TField("A", "Categoria_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Categorias))
+                            OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     SQL.Where(New TField("A", "Subcategoria_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Subcategorias))
+                            OperadoresFiltros.En, New TConjunto(Param.Subcategorias))
                 End If
 
             Else
@@ -1153,21 +1153,21 @@ Public Class TDescuento
                 SQL.Where(New TField("A", "Emp_Id"), New TValue(Param.Empresa))
                 If Param.Casas <> "Todas" Then
                     SQL.Where(New TField("A", "Casa_Id"), _
-                        OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Casas))
+                        OperadoresFiltros.En, New TConjunto(Param.Casas))
                 End If
                 If Param.Marcas <> "Todas" Then
                     SQL.Where(New TField("A", "Marca_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Marcas))
+                            OperadoresFiltros.En, New TConjunto(Param.Marcas))
                 End If
                 If Param.Categorias <> "Todas" Then
                     SQL.Where(New TField("A", "Categoria_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Categorias))
+                            OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     SQL.Where(New TField("A", "Subcategoria_Id"), _
-                            OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Subcategorias))
+                            OperadoresFiltros.En, New TConjunto(Param.Subcategorias))
                 End If
 
                 SQL.Where(New TField("B", "Prov_Id"), _
-                        OperadoresFiltros.De_acuerdoA, New TConjunto(Param.Proveedores))
+                        OperadoresFiltros.En, New TConjunto(Param.Proveedores))
 
                 SQL.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 SQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
@@ -1177,7 +1177,7 @@ Public Class TDescuento
             If Param.TipoFiltro = TParam.Nombre Then
                 ' Searching name plus id as one string lets the text filter match either the
                 ' article's name or its code.
-                SQL.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                SQL.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             SQL.OrdenBy("A", "Articulo_Nombre")
@@ -1498,24 +1498,24 @@ Public Class TDescuento
                 _QueryArticulos.From(New TFrom("Articulo_X_Proveedor", "B", True))
                 _QueryArticulos.Where(New TField("A", "Emp_Id"), New TValue(pParam.Empresa))
                 If pParam.Casas <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Casa_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Casas))
+                    _QueryArticulos.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
                 End If
                 If pParam.Marcas <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Marca_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Marcas))
+                    _QueryArticulos.Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(pParam.Marcas))
                 End If
                 ' Subcategorias is only applied together with Categorias. With Categorias set to
                 ' "Todas", any subcategory list is ignored.
                 If pParam.Categorias <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Categorias))
-                    _QueryArticulos.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Subcategorias))
+                    _QueryArticulos.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
+                    _QueryArticulos.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Subcategorias))
                 End If
 
-                _QueryArticulos.Where(New TField("B", "Prov_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Proveedores))
+                _QueryArticulos.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pParam.Proveedores))
                 _QueryArticulos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 _QueryArticulos.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 If pParam.Articulos <> "Todos" Then
                     _QueryArticulos.Where(New TField("A", "Articulo_Id"), _
-                        OperadoresFiltros.De_acuerdoA, New TConjuntoString(pParam.Articulos))
+                        OperadoresFiltros.En, New TConjuntoString(pParam.Articulos))
                 End If
             Else
                 _QueryArticulos.Selected(New TField("A", "Articulo_Id", "Id"))
@@ -1525,17 +1525,17 @@ Public Class TDescuento
                 _QueryArticulos.Where(New TField("A", "Emp_Id"), New TValue(pParam.Empresa))
 
                 If pParam.Casas <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Casa_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Casas))
+                    _QueryArticulos.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
                 End If
                 If pParam.Marcas <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Marca_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Marcas))
+                    _QueryArticulos.Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(pParam.Marcas))
                 End If
                 If pParam.Categorias <> "Todas" Then
-                    _QueryArticulos.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Categorias))
-                    _QueryArticulos.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.De_acuerdoA, New TConjunto(pParam.Subcategorias))
+                    _QueryArticulos.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
+                    _QueryArticulos.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Subcategorias))
                 End If
                 If pParam.Articulos <> "Todos" Then
-                    _QueryArticulos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.De_acuerdoA, New TConjuntoString(pParam.Articulos))
+                    _QueryArticulos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(pParam.Articulos))
                 End If
 
             End If

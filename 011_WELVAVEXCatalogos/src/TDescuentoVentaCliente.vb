@@ -121,7 +121,7 @@ Public Class TDescuentoVentaCliente
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(Param.Empresa))
 
                 If Param.Clientes <> "Todos" Then
-                    .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.IN_, New TConjunto(Param.Clientes))
+                    .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(Param.Clientes))
                 Else
                     ' This condition leaves out a customer row whose Cliente_Id is 0.
                     .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.diferente, New TValue(0))
@@ -132,7 +132,7 @@ Public Class TDescuentoVentaCliente
                 ' "MASIVO" relies on this to assign whole customer types.
                 If Param.Filtro <> String.Empty Then
 
-                    .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.IN_, New TConjunto(Param.Filtro))
+                    .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.En, New TConjunto(Param.Filtro))
 
                 Else
                     .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.diferente, New TValue(Param.Filtro))

@@ -276,7 +276,7 @@ Public Class TDescuentoVentaLaboratorio
                 .From(New TFrom("Laboratorio_Descuento_Venta", "A", True))
                 .Where(New TField("Emp_Id"), OperadoresFiltros.igual, New TValue(Param.Empresa))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Activo Then
@@ -344,14 +344,14 @@ Public Class TDescuentoVentaLaboratorio
 
                 ' Same filters as List, plus the ProductoId search.
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.ProductoId Then
                     ' Matches the Id converted to text and joined to the name, for example Id
                     ' 12 and name ABC give 12ABC. This lets one search text hit either part.
                     ' Only active rules qualify.
-                    .Where(New TField("convert(varchar,A.Laboratorio_Descuento_Venta_Id) + A.Laboratorio_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                    .Where(New TField("convert(varchar,A.Laboratorio_Descuento_Venta_Id) + A.Laboratorio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                     .Where(New TField("A", "Laboratorio_Activo"), OperadoresFiltros.igual, New TValue(True))
                 ElseIf Param.TipoFiltro = TParam.Activo Then
                     .Where(New TField("A", "Laboratorio_Activo"), OperadoresFiltros.igual, New TValue(True))
@@ -442,7 +442,7 @@ Public Class TDescuentoVentaLaboratorio
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Casa_Id"), OperadoresFiltros.igual, New TField("A", "Casa_Id"))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Laboratorio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Activo Then
@@ -498,7 +498,7 @@ Public Class TDescuentoVentaLaboratorio
 
                 ' A left join keeps the rule even when no customer is linked. In that case the
                 ' single row has DBNull in Cliente_Id.
-                Dim _Join1 As New TJoin(TTipoJoin.izquierdo, "Laboratorio_Descuento_Venta_Cadena", "B", True)
+                Dim _Join1 As New TJoin(TTipoJoin.Left, "Laboratorio_Descuento_Venta_Cadena", "B", True)
                 With _Join1
                     .Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.igual, New TField("B", "Laboratorio_Descuento_Venta_Id"))
                 End With

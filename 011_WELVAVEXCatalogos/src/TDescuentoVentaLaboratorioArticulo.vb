@@ -169,7 +169,7 @@ Public Class TDescuentoVentaLaboratorioArticulo
             ' An Articulo filter matches any product in the set, and an Id filter matches one
             ' discount. Any other TipoFiltro lists the whole table.
             If Param.TipoFiltro = TParam.Articulo Then
-                pSqlQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New AccesoDatos.TConjunto(Param.Articulo))
+                pSqlQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New AccesoDatos.TConjunto(Param.Articulo))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 pSqlQuery.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
 

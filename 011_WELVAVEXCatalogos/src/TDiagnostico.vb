@@ -263,7 +263,7 @@ Public Class TDiagnostico
             If Param.TipoFiltro = TParam.PorId Then
                 Sql.Where(New TField("A", "Diagnostico_Id"), OperadoresFiltros.Igual, New TValue(Param.Id)) 'Id
             ElseIf Param.TipoFiltro = TParam.PorNombre Then
-                Sql.Where(New TField("A", "Diagnostico_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre)) 'Nombre
+                Sql.Where(New TField("A", "Diagnostico_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre)) 'Nombre
             End If
 
             ' Sorted by name whichever filter applies.

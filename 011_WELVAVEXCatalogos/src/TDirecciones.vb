@@ -162,7 +162,7 @@ Public Class TDirecciones
             If Param.TipoFiltro = AccesoTablas.TParam.Id Then
                 _select.Where(New TField("A", "Entrega_id"), OperadoresFiltros.IGUAL, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Descripcion Then
-                _select.Where(New TField("A", "Entrega_Nombre"), OperadoresFiltros.CONTIENE, New AccesoDatos.TConjunto(Param.Nombre))
+                _select.Where(New TField("A", "Entrega_Nombre"), OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
             _select.OrdenBy(New TField("A", "Entrega_Nombre"), TipoOrden.ASCENDENTE)
             If _select.Open Then
@@ -203,7 +203,7 @@ Public Class TDirecciones
             If Param.TipoFiltro = AccesoTablas.TParam.Id Then
                 _select.Where(New TField("A", "Entrega_id"), OperadoresFiltros.IGUAL, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Descripcion Then
-                _select.Where(New TField("A", "Entrega_Nombre"), OperadoresFiltros.CONTIENE, New AccesoDatos.TConjunto(Param.Nombre))
+                _select.Where(New TField("A", "Entrega_Nombre"), OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
             _select.OrdenBy(New TField("A", "Entrega_Nombre"), TipoOrden.ASCENDENTE)
             If _select.Open Then

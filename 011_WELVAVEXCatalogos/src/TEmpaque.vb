@@ -196,7 +196,7 @@ Public Class TEmpaque
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("E", "Empaque_Codigo"), Nothing, New TValue(Param.Id))
                 End If
-                .OrdenBy(New TField("E", "Empaque_Codigo"), TipoOrden.Asc)
+                .OrdenBy(New TField("E", "Empaque_Codigo"), TipoOrden.Ascendente)
 
                 If .Open Then
                     ' Returns True even when no rows match; _Eof carries the empty case. Col is
@@ -271,7 +271,7 @@ Public Class TEmpaque
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("E", "Empaque_Codigo"), Nothing, New TValue(Param.Id))
                 End If
-                .OrdenBy(New TField("E", "Empaque_Codigo"), TipoOrden.Asc)
+                .OrdenBy(New TField("E", "Empaque_Codigo"), TipoOrden.Ascendente)
 
                 If .Open Then
                     Resultado = (From A As Object In .Data.Rows
@@ -445,7 +445,7 @@ Public Class TEmpaque
                 .Where(New TField("IDE", "SubPedido_Id"), Nothing, New TValue(pSubPedido_Id))
                 ' Rows with Error = 1 sort first, so the first row of the result shows whether any
                 ' of the listed codes failed.
-                .OrdenBy(New TField("", "Error"), TipoOrden.Desc)
+                .OrdenBy(New TField("", "Error"), TipoOrden.Descendente)
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -540,7 +540,7 @@ Public Class TEmpaque
 
                 .Where(New TField("IE", "Emp_Id"), Nothing, New TValue(_Cols.Emp_Id))
                 .Where(New TField("IE", "Empaque_Codigo"), OperadoresFiltros.En, New TConjuntoString(pEmpaques))
-                .OrdenBy(New TField("", "Error"), TipoOrden.Desc)
+                .OrdenBy(New TField("", "Error"), TipoOrden.Descendente)
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -607,7 +607,7 @@ Public Class TEmpaque
 
                 .Where(New TField("IE", "Emp_Id"), Nothing, New TValue(_Cols.Emp_Id))
                 .Where(New TField("IE", "Empaque_Codigo"), OperadoresFiltros.En, New TConjuntoString(pEmpaques))
-                .OrdenBy(New TField("", "Error"), TipoOrden.Desc)
+                .OrdenBy(New TField("", "Error"), TipoOrden.Descendente)
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -735,7 +735,7 @@ Public Class TEmpaque
                 ' fragments form one condition. Keep the two parentheses paired. AND binds before
                 ' OR, so every active unit passes, while an inactive unit passes only when its
                 ' state is neither 'CEDI' nor 'PERD'.
-                .Where(New TField("", "(IE.Empaque_Activo = 1 Or IE.Empaque_Activo = 0 And IE.Empaque_Estado"), OperadoresFiltros.NoEn, New TField("", "'CEDI','PERD')"))
+                .Where(New TField("", "(IE.Empaque_Activo = 1 Or IE.Empaque_Activo = 0 And IE.Empaque_Estado"), OperadoresFiltros.No_En, New TField("", "'CEDI','PERD')"))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)

@@ -175,7 +175,7 @@ Public Class TEmpleado
             If Param.TipoFiltro = TParam.Id Then
                 Tbl.Where(New TField("A", "Empleado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Tbl.Open() Then
@@ -220,7 +220,7 @@ Public Class TEmpleado
             If Param.TipoFiltro = TParam.Id Then
                 Tbl.Where(New TField("A", "Empleado_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Tbl.Open Then
@@ -260,7 +260,7 @@ Public Class TEmpleado
             Tbl.Selected(New TField("A", "Empleado_Identificador"))
             Tbl.Selected(New TField("A", "Empleado_Registro_Huella_Obligatorio"))
             Tbl.From(New TFrom("Empleado", "A", True))
-            Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Semejante, New TConjunto(pNombre))
+            Tbl.Where(New TField("A", "Empleado_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pNombre))
 
             If Tbl.Open Then
                 ' On success the rows are stored but no record is loaded, so Col keeps its

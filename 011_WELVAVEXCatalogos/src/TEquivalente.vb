@@ -174,7 +174,7 @@ Public Class TEquivalente
             Query.Selected(New TField("A", "Equivalente_Id"))
             Query.Selected(New TField("A", "Equivalente_Principal"))
             ' This constant False column exists only in the first query's result.
-            Query.Selected(New TCast(New TValue(False), TypeField.LogicoBit, "Desmarcar"))
+            Query.Selected(New TCast(New TValue(False), TypeField.Bit, "Desmarcar"))
             Query.From(New TFrom("Articulo_Equivalente", "A", True))
             Query.From(New TFrom("Articulo_Info", "B", True))
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))

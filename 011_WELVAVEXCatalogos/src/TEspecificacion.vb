@@ -122,7 +122,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .SetValue("Espec_Orden", New TValue(_Cols.Orden))
                 .SetValue("Espec_Fec_Actualizacion", New TValue(Now))
 
-                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_Cols.Espec_Id))
+                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 If .Execute() Then
                     ' The menu id comes from the 1 to 30 mapping. Outside that range the rename
@@ -161,7 +161,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .SetValue("Espec_Orden", New TValue(_Cols.Orden))
                 .SetValue("Espec_Fec_Actualizacion", New TValue(Now))
 
-                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_Cols.Espec_Id))
+                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 If .Execute() Then
 
@@ -196,7 +196,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 .From(New TFrom("articulo_especif_definicion", "A", True))
 
-                .Where(New TField("A", "Espec_Tipo"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_CampoMultiple))
+                .Where(New TField("A", "Espec_Tipo"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_CampoMultiple))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)
@@ -233,7 +233,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             With Tran
                 .Table = "articulo_especif_definicion"
 
-                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_Cols.Espec_Id))
+                .Where(New TField("Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 If .Execute() Then
                     IdMenu = ObtenerMenuId_EspecificacionCustom(_Cols.Espec_Id)
@@ -270,7 +270,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 .From(New TFrom("articulo_especif_definicion", "A", True))
 
-                .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_Cols.Espec_Id))
+                .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -320,9 +320,9 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 ' Any other TipoFiltro adds no condition, so every specification is listed.
                 If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.pNombre Then
-                    .Where(New TField("A", "Espec_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.pLike, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Espec_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.pId Then
-                    .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(Param.Id))
+                    .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
 
                 If .Open Then
@@ -363,9 +363,9 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .From(New TFrom("articulo_especif_definicion", "A", True))
 
                 If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.pNombre Then
-                    .Where(New TField("A", "Espec_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.pLike, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Espec_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.pId Then
-                    .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(Param.Id))
+                    .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
 
                 If .Open Then
@@ -396,8 +396,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             With Tran
                 .Selected(New TField("A", "Espec_Id"))
                 .From(New TFrom("articulo_especif_definicion", "A", True))
-                .Where(New TField("A", "Espec_Orden"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pOrden))
-                .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pDiferente, New TValue(pEspec_Id))
+                .Where(New TField("A", "Espec_Orden"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pOrden))
+                .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New TValue(pEspec_Id))
                 If .Open Then
                     Return .RowCount > 0
                 Else
@@ -512,8 +512,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             .From(New TFrom("Seg_Menu", "A", True))
 
-            .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(200))
-            .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(IdMenu))
+            .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(200))
+            .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(IdMenu))
 
             If .Open Then
                 If _Cols.Tipo = _CampoMultiple Then
@@ -655,8 +655,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .SetValue("Menu_Nombre", New WELVAVEX.AccesoDatos.TValue(pMenuNombre))
                 .SetValue("Menu_Nombre_Corto", New WELVAVEX.AccesoDatos.TValue(pMenuNombre))
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute() Then
                     Save_Msg(Me, Tran.MSG_Error, "ActualizarMenu")
@@ -683,8 +683,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             With Tran
                 .Table = "Seg_Menu_Opciones_x_Usuario"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -693,8 +693,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Opciones_x_Rol"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -703,8 +703,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_x_Usuario"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -713,8 +713,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_x_Rol"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -723,8 +723,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Favoritos"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -733,8 +733,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu_Opciones"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -743,8 +743,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Clear()
                 .Table = "Seg_Menu"
 
-                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pMenuId))
+                .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+                .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pMenuId))
 
                 If Not .Execute Then
                     Throw New Exception(Tran.MSG_Error)
@@ -845,7 +845,7 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
             With Tran
                 .Table = "Articulo_Espec_Custom"
 
-                .Where(New TField("Espec_Id"), OperadoresFiltros.pIgual, New TValue(_Cols.Espec_Id))
+                .Where(New TField("Espec_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 Return .Execute()
             End With
@@ -938,11 +938,11 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 ' A left join keeps specifications that have no custom value row. A match needs
                 ' company, specification and custom value id all to agree with C.
-                TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "D", True)
+                TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_Espec_Custom", "D", True)
                 With TJoin
-                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.pIgual, New TField("C", "Emp_Id"))
-                    .Where(New TField("D", "Espec_Id"), OperadoresFiltros.pIgual, New TField("C", "Espec_Id"))
-                    .Where(New TField("D", "Espec_Custom_Id"), OperadoresFiltros.pIgual, New TField("C", "Espec_Custom_Id"))
+                    .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                    .Where(New TField("D", "Espec_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Id"))
+                    .Where(New TField("D", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("C", "Espec_Custom_Id"))
                 End With
 
                 .Selected(New TField("B", "Espec_Id", "Id"))
@@ -954,12 +954,12 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .From(New TFrom("Articulo_Especificacion", "C", True))
                 .From(TJoin)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.pIgual, New TValue(pEmp_Id))
-                .Where(New TField("A", "GrupoEsp_Id"), OperadoresFiltros.pIgual, New TValue(pGrupoEsp_Id))
-                .Where(New TField("B", "Espec_Id"), OperadoresFiltros.pIgual, New TField("A", "Espec_Id"))
-                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.pIgual, New TField("A", "Emp_Id"))
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.pIgual, New TValue(pArticulo_Id))
-                .Where(New TField("C", "Espec_Id"), OperadoresFiltros.pIgual, New TField("B", "Espec_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("A", "GrupoEsp_Id"), OperadoresFiltros.Igual, New TValue(pGrupoEsp_Id))
+                .Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TField("A", "Espec_Id"))
+                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
+                .Where(New TField("C", "Espec_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Id"))
 
             End With
             If Tran.Open Then
@@ -1093,8 +1093,8 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             .From(New TFrom("Seg_Menu", "A", True))
 
-            .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(pModulo))
-            .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(IdMenu))
+            .Where(New TField("Modulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pModulo))
+            .Where(New TField("Menu_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(IdMenu))
 
             If .Open Then
                 ' The existence check above, the rename and the delete all filter on pModulo.
@@ -1231,16 +1231,16 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
 
                 .From(New TFrom("Cliente", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pIgual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
                 If IsNumeric(pValor) Then
-                    .WhereOR(New TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.pLike, New TConjunto(pValor))
-                    .WhereOR(New TField("A", "Cliente_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.pLike, New TConjunto(pValor))
+                    .WhereOR(New TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New TConjunto(pValor))
+                    .WhereOR(New TField("A", "Cliente_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New TConjunto(pValor))
                 Else
-                    .Where(New TField("A", "Cliente_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.pLike, New TConjunto(pValor))
+                    .Where(New TField("A", "Cliente_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New TConjunto(pValor))
                 End If
 
-                .OrdenBy("A", "Cliente_Nombre", WELVAVEX.AccesoDatos.TipoOrden.ASC)
+                .OrdenBy("A", "Cliente_Nombre", WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)

@@ -182,7 +182,7 @@ Public Class TEspecificacionCustom
                 End If
 
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("Espec_Custom_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("Espec_Custom_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("Espec_Custom_Id"), , New TValue(Param.Id))
                 End If
@@ -233,7 +233,7 @@ Public Class TEspecificacionCustom
                 End If
 
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("Espec_Custom_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("Espec_Custom_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = (TParam.Id) Then
                     .Where(New TField("Espec_Custom_Id"), , New TValue(Param.Id))
                 End If

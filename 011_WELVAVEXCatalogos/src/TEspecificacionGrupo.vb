@@ -166,7 +166,7 @@ Public Class TEspecificacionGrupo
             ' Any other TipoFiltro applies no extra condition and lists every group of the
             ' company.
             If Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
-                Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Nombre"), AccesoDatos.OperadoresFiltros.Contenga, New AccesoDatos.TConjunto(Param.Nombre))
+                Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Id Then
                 Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Id"), New AccesoDatos.TValue(Param.Id))
             End If
@@ -210,7 +210,7 @@ Public Class TEspecificacionGrupo
             Query.From(New AccesoDatos.TFrom("articulo_especif_grupo", "A", True))
             Query.Where(New AccesoDatos.TField("A", "Emp_Id"), New AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
-                Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Nombre"), AccesoDatos.OperadoresFiltros.Contenga, New AccesoDatos.TConjunto(Param.Nombre))
+                Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Id Then
                 Query.Where(New AccesoDatos.TField("A", "GrupoEsp_Id"), New AccesoDatos.TValue(Param.Id))
             End If

@@ -278,7 +278,7 @@ Public Class TEspecificacionesXGrupos
         Try
             ' The group and company filters sit in the LEFT JOIN condition, not in WHERE. That
             ' keeps definitions with no link in the result; their B columns come back null.
-            Dim Sql As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.LeftJoin, "Articulo_Especif_x_Grupo", "B")
+            Dim Sql As New WELVAVEX.AccesoDatos.TJoin(TTipoJoin.Left, "Articulo_Especif_x_Grupo", "B")
 
             Sql.Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TField("A", "Espec_Id"))
             Sql.Where(New TField("B", "GrupoEsp_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
@@ -307,7 +307,7 @@ Public Class TEspecificacionesXGrupos
                 Sql2.Where(New TField("A", "Espec_Tipo"), OperadoresFiltros.Igual, New TValue(Param.Filtro.Trim))
             End If
 
-            Sql2.OrdenBy(New TField("A", "Espec_Orden"), TipoOrden.Asc)
+            Sql2.OrdenBy(New TField("A", "Espec_Orden"), TipoOrden.Ascendente)
 
             If Sql2.Open Then
 
@@ -560,8 +560,8 @@ Public Class TEspecificacionesXGrupos
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
             Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArtid))
 
-            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("A", "Espec_Id"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("A", "Espec_Id"), TipoOrden.Ascendente)
 
             If Sql.Open Then
                 lEspecificaciones = (From A
@@ -656,7 +656,7 @@ Public Class TEspecificacionesXGrupos
             Sql.From(New TFrom("Articulo_Especificacion ", "A"))
             ' LEFT JOIN, so a value with no custom entry still appears; only its B columns are
             ' null.
-            Dim Join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "B")
+            Dim Join As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "B")
             Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Join.Where(New TField("A", "Espec_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Id"))
             Join.Where(New TField("A", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Custom_Id"))
@@ -668,9 +668,9 @@ Public Class TEspecificacionesXGrupos
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            Sql.OrdenBy(New TField("A", "Articulo_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("F", "Espec_Orden"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("A", "Articulo_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("F", "Espec_Orden"), TipoOrden.Ascendente)
 
 
             If Sql.Open Then
@@ -721,7 +721,7 @@ Public Class TEspecificacionesXGrupos
             Sql.From(New TFrom("Articulo", "C"))
             Sql.From(New TFrom("Articulo_Especif_Definicion", "F"))
             Sql.From(New TFrom("Articulo_Especificacion ", "A"))
-            Dim Join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "B")
+            Dim Join As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "B")
             Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Join.Where(New TField("A", "Espec_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Id"))
             Join.Where(New TField("A", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("B", "Espec_Custom_Id"))
@@ -733,9 +733,9 @@ Public Class TEspecificacionesXGrupos
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             Sql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            Sql.OrdenBy(New TField("A", "Articulo_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("F", "Espec_Orden"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("A", "Articulo_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("A", "Espec_Custom_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("F", "Espec_Orden"), TipoOrden.Ascendente)
 
 
             If Sql.Open Then
@@ -787,13 +787,13 @@ Public Class TEspecificacionesXGrupos
             Sql.From(New TFrom("Articulo_Especif_Definicion", "D"))
             Sql.From(New TFrom("Articulo_Especificacion ", "AE"))
 
-            Dim Join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "AC")
+            Dim Join As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "AC")
 
             Join.Where(New TField("AE", "Emp_Id"), OperadoresFiltros.Igual, New TField("AC", "Emp_Id"))
             Join.Where(New TField("AE", "Espec_Id"), OperadoresFiltros.Igual, New TField("AC", "Espec_Id"))
             ' Here the stored value holds a custom entry's id as text. The id is cast to
             ' string so the two columns compare as equal types.
-            Join.Where(New TField("AE", "ArtEsp_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Espec_Custom_Id"), TypeField.TString))
+            Join.Where(New TField("AE", "ArtEsp_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Espec_Custom_Id"), TypeField.Varchar))
 
             Sql.From(Join)
 
@@ -819,7 +819,7 @@ Public Class TEspecificacionesXGrupos
             Exist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
             Exist.Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TValue(pEspecificacion))
             ' The match uses LIKE on whatever TConjunto builds from pCustom.
-            Exist.Where(New TField("A", "Espec_Custom_Nombre"), OperadoresFiltros.Like, New TConjunto(pCustom))
+            Exist.Where(New TField("A", "Espec_Custom_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pCustom))
 
             Exist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Exist.Where(New TField("A", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("B", "ArtEsp_Valor"))
@@ -830,9 +830,9 @@ Public Class TEspecificacionesXGrupos
 
             Sql.AndExits(Exist)
 
-            Sql.OrdenBy(New TField("AE", "Articulo_id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("AE", "Espec_Custom_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("D", "Espec_Orden"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("AE", "Articulo_id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("AE", "Espec_Custom_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("D", "Espec_Orden"), TipoOrden.Ascendente)
 
             If Sql.Open Then
 
@@ -895,11 +895,11 @@ Public Class TEspecificacionesXGrupos
             Sql.From(New TFrom("Articulo_Especif_Definicion", "D"))
             Sql.From(New TFrom("Articulo_Especificacion ", "AE"))
 
-            Dim Join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Espec_Custom", "AC")
+            Dim Join As New TJoin(TTipoJoin.Left, "Articulo_Espec_Custom", "AC")
 
             Join.Where(New TField("AE", "Emp_Id"), OperadoresFiltros.Igual, New TField("AC", "Emp_Id"))
             Join.Where(New TField("AE", "Espec_Id"), OperadoresFiltros.Igual, New TField("AC", "Espec_Id"))
-            Join.Where(New TField("AE", "ArtEsp_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Espec_Custom_Id"), TypeField.TString))
+            Join.Where(New TField("AE", "ArtEsp_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Espec_Custom_Id"), TypeField.Varchar))
 
             Sql.From(Join)
 
@@ -918,7 +918,7 @@ Public Class TEspecificacionesXGrupos
 
             Exist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
             Exist.Where(New TField("B", "Espec_Id"), OperadoresFiltros.Igual, New TValue(pEspecificacion))
-            Exist.Where(New TField("A", "Espec_Custom_Nombre"), OperadoresFiltros.Like, New TConjunto(pCustom))
+            Exist.Where(New TField("A", "Espec_Custom_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pCustom))
 
             Exist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Exist.Where(New TField("A", "Espec_Custom_Id"), OperadoresFiltros.Igual, New TField("B", "ArtEsp_Valor"))
@@ -929,9 +929,9 @@ Public Class TEspecificacionesXGrupos
 
             Sql.AndExits(Exist)
 
-            Sql.OrdenBy(New TField("AE", "Articulo_id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("AE", "Espec_Custom_Id"), TipoOrden.Asc)
-            Sql.OrdenBy(New TField("D", "Espec_Orden"), TipoOrden.Asc)
+            Sql.OrdenBy(New TField("AE", "Articulo_id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("AE", "Espec_Custom_Id"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("D", "Espec_Orden"), TipoOrden.Ascendente)
 
             If Sql.Open Then
 

@@ -367,7 +367,7 @@ Public Class TEvento
             Stm.From(New TFrom("Evento_Encabezado", "A", True))
 
             Stm.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
-            Stm.Where(New TField("A", "Evento_Descripcion"), OperadoresFiltros.[Like], New TConjunto(_Cols.Descripcion))
+            Stm.Where(New TField("A", "Evento_Descripcion"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Descripcion))
             If Stm.Open Then
                 _Eof = (Stm.RowCount <= 0)
                 Clear()

@@ -113,7 +113,7 @@ Public Class TFEActividadEconomica
                 If Param.TipoFiltro = TParam.Nombre Then
                     ' The name and the code are joined into one string, so a single pattern
                     ' matches on either of them.
-                    .Where(New TField("A", "Actividad_Nombre + A.Actividad_Id"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Actividad_Nombre + A.Actividad_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
                 .OrdenBy("A", "Actividad_Nombre", TipoOrden.Ascendente)
                 If .Open Then

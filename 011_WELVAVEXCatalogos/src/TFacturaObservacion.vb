@@ -548,7 +548,7 @@ Public Class TFacturaObservacion
             lSql.From(New TFrom("Factura_Observacion", "A", True))
             lSql.OrdenBy(New TField("A", "Observ_Orden"), TipoOrden.Ascendente)
             If Param.TipoFiltro = TParam.Nombre Then
-                lSql.Where(New TField("A", "Observ_Nombre"), OperadoresFiltros.Igual_Mayor, New TConjunto(Param.Nombre))
+                lSql.Where(New TField("A", "Observ_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 lSql.Where(New TField("A", "Observ_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Activo Then
@@ -659,7 +659,7 @@ Public Class TFacturaObservacion
             lSql.From(New TFrom("Factura_Observacion", "A", True))
             lSql.OrdenBy(New TField("A", "Observ_Orden"), TipoOrden.Ascendente)
             If Param.TipoFiltro = TParam.Nombre Then
-                lSql.Where(New TField("A", "Observ_Nombre"), OperadoresFiltros.Igual_Mayor, New TConjunto(Param.Nombre))
+                lSql.Where(New TField("A", "Observ_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 lSql.Where(New TField("A", "Observ_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Activo Then

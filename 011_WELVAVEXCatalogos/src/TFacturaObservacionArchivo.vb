@@ -210,9 +210,9 @@ Public Class TFacturaObservacionArchivo
 
             SP.ResultData = True
             SP.SpName = "Factura_Observacion_Genera_Archivo"
-            SP.Param(New TValue(pEmp_Id), TTipoParamSP.ParamIN)
-            SP.Param(New TValue(pTipoDoc_Id), TTipoParamSP.ParamIN)
-            SP.Param(New TValue(Cliente_id), TTipoParamSP.ParamIN)
+            SP.Param(New TValue(pEmp_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(pTipoDoc_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(Cliente_id), TTipoParamSP.Input)
 
             If SP.Execute Then
                 If Not IsNothing(SP.Data) Then

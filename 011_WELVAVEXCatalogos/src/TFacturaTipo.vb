@@ -162,7 +162,7 @@ Public Class TFacturaTipo
                 Q.Where(New TField("A", "Factura_Tipo_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' Matches names that start with Param.Nombre.
-                Q.Where(New TField("A", "Factura_Tipo_Nombre"), OperadoresFiltros.Empieza, New TConjunto(Param.Nombre))
+                Q.Where(New TField("A", "Factura_Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Param.Filtrar_x_Tipo = True Then
@@ -205,7 +205,7 @@ Public Class TFacturaTipo
             If Param.TipoFiltro = TParam.Id Then
                 Q.Where(New TField("A", "Factura_Tipo_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Q.Where(New TField("A", "Factura_Tipo_Nombre"), OperadoresFiltros.Empieza, New TConjunto(Param.Nombre))
+                Q.Where(New TField("A", "Factura_Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Param.Filtrar_x_Tipo = True Then

@@ -94,8 +94,8 @@ Public Class TFormatoIdentificacion
             m_Update.SetValue("Formato_Validar_API", New TValue(_Cols.ValidarAPI))
             ' The filter needs both Emp_id and Formato_id because Ids are numbered per company, so
             ' Formato_id alone can match rows of other companies.
-            m_Update.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            m_Update.Where(New TField("Formato_id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            m_Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            m_Update.Where(New TField("Formato_id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
             If m_Update.Execute Then
                 Return True
@@ -121,8 +121,8 @@ Public Class TFormatoIdentificacion
                 Throw New Exception("Formato de identificación ya está siendo utilizado en un dato tributario, no es posible eliminarlo.")
             End If
             Delete.Table = "Formato_Identificacion"
-            Delete.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Delete.Where(New TField("Formato_id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            Delete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Delete.Where(New TField("Formato_id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Delete.Execute Then
                 Return True
             Else
@@ -151,8 +151,8 @@ Public Class TFormatoIdentificacion
             m_Sql.Selected(New TField("A", "Formato_Extranjero"))
             m_Sql.Selected(New TField("A", "Formato_Validar_API"))
             m_Sql.From(New TFrom("Formato_Identificacion", "A"))
-            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If m_Sql.Open Then
                 If m_Sql.RowCount > 0 Then
                     _Eof = False
@@ -189,13 +189,13 @@ Public Class TFormatoIdentificacion
             m_Sql.Selected(New TField("A", "Formato_Nombre", "Nombre"))
             m_Sql.Selected(New TField("A", "Formato_Validar_API", "ValidarAPI"))
             m_Sql.From(New TFrom("Formato_Identificacion", "A"))
-            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' A TipoFiltro other than Id or Nombre leaves only the company filter, so every format
             ' of the company is listed.
             If Param.TipoFiltro = TParam.Id Then
-                m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                m_Sql.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                m_Sql.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             m_Sql.OrdenBy(New TField("A", "Formato_Nombre"))
             If m_Sql.Open Then
@@ -228,11 +228,11 @@ Public Class TFormatoIdentificacion
             m_Sql.Selected(New TField("A", "Formato_Extranjero", "Extranjero"))
             m_Sql.Selected(New TField("A", "Formato_Validar_API", "ValidarAPI"))
             m_Sql.From(New TFrom("Formato_Identificacion", "A"))
-            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            m_Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                m_Sql.Where(New TField("A", "Formato_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                m_Sql.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                m_Sql.Where(New TField("A", "Formato_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             m_Sql.OrdenBy(New TField("A", "Formato_Nombre"))
             If m_Sql.Open Then
@@ -285,7 +285,7 @@ Public Class TFormatoIdentificacion
         Dim NextID As New TQuery(_Transaccion.Conexion)
         NextID.Selected(New TMax(New TField("A", "Formato_id"), "Maximo"))
         NextID.From(New TFrom("Formato_Identificacion", "A"))
-        NextID.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+        NextID.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If NextID.Open Then
             If IsDBNull(NextID.Data.Rows(0).Item("Maximo")) Then
                 Return 1
@@ -305,11 +305,11 @@ Public Class TFormatoIdentificacion
             Dim Sql_Select As New TQuery(_Transaccion.Conexion)
             Sql_Select.Selected(New TField("A", "Formato_Codigo_Interfaz"))
             Sql_Select.From(New TFrom("formato_identificacion", "A"))
-            Sql_Select.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            Sql_Select.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' Rows with the record's own Formato_id are left out, so on Modify the row being
             ' edited does not count as a duplicate of itself.
-            Sql_Select.Where(New TField("Formato_id"), OperadoresFiltros._Diferente, New TValue(_Cols.Id))
-            Sql_Select.Where(New TField("Formato_Codigo_Interfaz"), OperadoresFiltros._Igual, New TValue(_Cols.CodigoInterfaz))
+            Sql_Select.Where(New TField("Formato_id"), OperadoresFiltros.Diferente, New TValue(_Cols.Id))
+            Sql_Select.Where(New TField("Formato_Codigo_Interfaz"), OperadoresFiltros.Igual, New TValue(_Cols.CodigoInterfaz))
             If Sql_Select.Open Then
                 If Sql_Select.RowCount > 0 Then
                     'Datos existe
@@ -334,7 +334,7 @@ Public Class TFormatoIdentificacion
             Dim Sql_Select As New TQuery(_Transaccion.Conexion)
             Sql_Select.Selected(New TField("A", "Identificacion_Id"))
             Sql_Select.From(New TFrom("FE_Identificacion_Tributaria", "A"))
-            Sql_Select.Where(New TField("A", "Identificacion_Formato"), OperadoresFiltros._Igual, New TValue(_Cols.Id))
+            Sql_Select.Where(New TField("A", "Identificacion_Formato"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Sql_Select.Open Then
                 If Sql_Select.RowCount > 0 Then
                     'Datos existe

@@ -194,7 +194,7 @@ Public Class TGLN
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Identificacion Then
                 Q1.Where(New TField("A", "GLN_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Identificacion))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Q1.Where(New TField("A", "GLN_Descripcion"), OperadoresFiltros.Como, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
+                Q1.Where(New TField("A", "GLN_Descripcion"), OperadoresFiltros.Parecido, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
             End If
 
             If Q1.Open Then
@@ -241,7 +241,7 @@ Public Class TGLN
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Identificacion Then
                 Q1.Where(New TField("A", "GLN_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Identificacion))
         ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Q1.Where(New TField("A", "GLN_Descripcion"), OperadoresFiltros.Como, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
+                Q1.Where(New TField("A", "GLN_Descripcion"), OperadoresFiltros.Parecido, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
             End If
 
         If Q1.Open Then

@@ -64,9 +64,9 @@ Public Class TImpresor_PickinList
                 .SetValue("Impresor_Nombre", New AccesoDatos.TValue(_Cols.Nombre))
                 .SetValue("Impresor_Fec_Actualizacion", New AccesoDatos.TValue(_Cols.Fec_Actualizacion))
 
-                .Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                .Where(New AccesoDatos.TField("Impresor_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
+                .Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                .Where(New AccesoDatos.TField("Impresor_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
 
                 If .Execute Then
                     Return (True)
@@ -93,9 +93,9 @@ Public Class TImpresor_PickinList
             cmd = New AccesoDatos.TDelete(_Transaccion.Conexion)
             With cmd
                 .Table = "Inv_Impresor_PickinList"
-                .Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                .Where(New AccesoDatos.TField("Impresor_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
+                .Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                .Where(New AccesoDatos.TField("Impresor_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
 
                 If .Execute Then
                     Return (True)
@@ -131,9 +131,9 @@ Public Class TImpresor_PickinList
                 .Selected(New AccesoDatos.TField("A", "Impresor_Fec_Actualizacion"))
 
                 .From(New AccesoDatos.TFrom("Inv_Impresor_PickinList", "A", True))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                .Where(New AccesoDatos.TField("A", "Impresor_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                .Where(New AccesoDatos.TField("A", "Impresor_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Impresor_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -188,8 +188,8 @@ Public Class TImpresor_PickinList
                 .From(New AccesoDatos.TFrom("Inv_Impresor_PickinList", "A", True))
 
 
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(Param.Empresa))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(Param.Sucursal))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Empresa))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Sucursal))
 
                 If .Open Then
                     _Eof = .RowCount <= 0
@@ -235,8 +235,8 @@ Public Class TImpresor_PickinList
                 .From(New AccesoDatos.TFrom("Inv_Impresor_PickinList", "A", True))
 
 
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(Param.Empresa))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual,
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Empresa))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual,
                        New AccesoDatos.TValue(Param.Sucursal))
 
 
@@ -350,9 +350,9 @@ Public Class TImpresor_PickinList
         With cmd
             .Selected(New AccesoDatos.TMax(New AccesoDatos.TField("A", "Impresor_Id"), "Maximo"))
             .From(New AccesoDatos.TFrom("Inv_Impresor_PickinList", "A", True))
-            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual,
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual,
                    New AccesoDatos.TValue(_Cols.Emp_Id))
-            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual,
+            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual,
                    New AccesoDatos.TValue(_Cols.Suc_Id))
 
             If .Open Then

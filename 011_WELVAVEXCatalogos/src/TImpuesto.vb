@@ -167,7 +167,7 @@ Public Class TImpuesto
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 ' This matches names that start with Param.Nombre, not names that merely
                 ' contain it.
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -202,7 +202,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -271,7 +271,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.AndExits(Sql1)
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
@@ -325,7 +325,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -369,7 +369,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -417,7 +417,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Iniciando_Con, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then

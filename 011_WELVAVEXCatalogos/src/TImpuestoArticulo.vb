@@ -288,7 +288,7 @@ Public Class TImpuestoArticulo
                             .Selected(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
                             .From(New TFrom("Articulo", "A", True))
                             .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Emp_Id))
-                            .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), OperadoresFiltros.NoIgual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Articulo_Id))
+                            .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(Art.Col.Articulo_Id))
                             .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Variable_Conjunto))
                             If .Open Then
                                 If .RowCount > 0 Then
@@ -352,7 +352,7 @@ Public Class TImpuestoArticulo
                             .Selected(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
                             .From(New TFrom("Articulo", "A", True))
                             .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Emp_Id))
-                            .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), OperadoresFiltros.NoIgual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Articulo_Id))
+                            .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue(Art.Col.Articulo_Id))
                             .Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Art.Col.Variable_Conjunto))
                             If .Open Then
                                 If .RowCount > 0 Then

@@ -76,9 +76,9 @@ Public Class TImpuestoExcentoCliente
 
             Dim Modif As New TUpdate(_Transaccion.Conexion)
             Modif.Table = "Impuesto_Exento_Cliente"
-            Modif.Where(New TField("Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            Modif.Where(New TField("Cliente_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_ID))
-            Modif.Where(New TField("Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            Modif.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Modif.Where(New TField("Cliente_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_ID))
+            Modif.Where(New TField("Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If Modif.Execute() Then
                 Return True
@@ -103,9 +103,9 @@ Public Class TImpuestoExcentoCliente
 
             Dim Remov As New TDelete(_Transaccion.Conexion)
             Remov.Table = "Impuesto_Exento_Cliente"
-            Remov.Where(New TField("Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            Remov.Where(New TField("Cliente_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_ID))
-            Remov.Where(New TField("Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            Remov.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Remov.Where(New TField("Cliente_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_ID))
+            Remov.Where(New TField("Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If Remov.Execute() Then
                 Return True
@@ -132,9 +132,9 @@ Public Class TImpuestoExcentoCliente
             SQLQ.Selected(New TField("A", "Impuesto_ID"))
             SQLQ.From(New TFrom("Impuesto_Exento_Cliente", "A", True))
 
-            SQLQ.Where(New TField("A", "Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            SQLQ.Where(New TField("A", "Cliente_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_ID))
-            SQLQ.Where(New TField("A", "Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            SQLQ.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            SQLQ.Where(New TField("A", "Cliente_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_ID))
+            SQLQ.Where(New TField("A", "Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
 
             If SQLQ.Open Then
@@ -180,9 +180,9 @@ Public Class TImpuestoExcentoCliente
             SQLQ.Selected(New WELVAVEX.AccesoDatos.TField("A", "Cliente_ID"))
             SQLQ.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"))
             SQLQ.From(New WELVAVEX.AccesoDatos.TFrom("Impuesto_Exento_Cliente", "A", True))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_ID))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If SQLQ.Open Then
                 ' An empty result still returns True. Callers tell "no rows" apart through Eof,
@@ -289,9 +289,9 @@ Public Class TImpuestoExcentoTipoCliente
 
             Dim Modif As New TUpdate(_Transaccion.Conexion)
             Modif.Table = "Impuesto_Exento_Tipo_Cliente"
-            Modif.Where(New TField("Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            Modif.Where(New TField("Tipo_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Tipo_ID))
-            Modif.Where(New TField("Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            Modif.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Modif.Where(New TField("Tipo_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_ID))
+            Modif.Where(New TField("Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If Modif.Execute() Then
                 Return True
@@ -315,9 +315,9 @@ Public Class TImpuestoExcentoTipoCliente
 
             Dim Remov As New TDelete(_Transaccion.Conexion)
             Remov.Table = "Impuesto_Exento_Tipo_Cliente"
-            Remov.Where(New TField("Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            Remov.Where(New TField("Tipo_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Tipo_ID))
-            Remov.Where(New TField("Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            Remov.Where(New TField("Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            Remov.Where(New TField("Tipo_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_ID))
+            Remov.Where(New TField("Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If Remov.Execute() Then
                 Return True
@@ -346,9 +346,9 @@ Public Class TImpuestoExcentoTipoCliente
             SQLQ.Selected(New TField("A", "Impuesto_ID"))
             SQLQ.From(New TFrom("Impuesto_Exento_Tipo_Cliente", "A", True))
 
-            SQLQ.Where(New TField("A", "Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            SQLQ.Where(New TField("A", "Tipo_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Tipo_ID))
-            SQLQ.Where(New TField("A", "Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            SQLQ.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            SQLQ.Where(New TField("A", "Tipo_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_ID))
+            SQLQ.Where(New TField("A", "Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
 
             If SQLQ.Open Then
@@ -391,9 +391,9 @@ Public Class TImpuestoExcentoTipoCliente
             SQLQ.Selected(New WELVAVEX.AccesoDatos.TField("A", "Tipo_ID"))
             SQLQ.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"))
             SQLQ.From(New WELVAVEX.AccesoDatos.TFrom("Impuesto_Exento_Tipo_Cliente", "A", True))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_ID))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Tipo_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Tipo_ID))
-            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"), OperadoresFiltros._Igual, New TValue(_Cols.Impuesto_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Tipo_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_ID))
+            SQLQ.Where(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Impuesto_ID))
 
             If SQLQ.Open Then
                 ' Zero rows still returns True, so callers must check Eof.

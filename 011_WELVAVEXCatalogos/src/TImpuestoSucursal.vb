@@ -187,7 +187,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
     End Function
     Public Overrides Function List(ByVal Param As ParamFilter) As Boolean
         Try
-            Dim J As New TJoin(TTipoJoin.Left_Join, "Impuesto_Sucursal", "B", True)
+            Dim J As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "B", True)
             J.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             J.Where(New TField("B", "Suc_Id"), , New TField("A", "Suc_Id"))
             J.Where(New TField("B", "Impuesto_Id"), , New TValue(Param.Id))
@@ -395,7 +395,7 @@ Public Class TImpuestoSucursal : Inherits TManagerTable
     Public Function Lista(ByVal Param As ParamFilter) As List(Of TRegImpuestoSucursal)
         Try
             Dim _ListaImpuestos As New List(Of TRegImpuestoSucursal)
-            Dim _Join As New TJoin(TTipoJoin.Left_Join, "Impuesto", "B", True)
+            Dim _Join As New TJoin(TTipoJoin.Left, "Impuesto", "B", True)
             _Join.Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
             _Join.Where(New TField("B", "Impuesto_Id"), , New TField("A", "Impuesto_Id"))
 

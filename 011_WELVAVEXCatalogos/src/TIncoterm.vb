@@ -52,8 +52,8 @@ Public Class TIncoterm
             ' locates the row.
             _Sql.SetValue("Incoterm_Nombre", New TValue(_Cols.Nombre))
             _Sql.SetValue("Incoterm_Fec_Actualizacion", New TValue(Now))
-            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.I, New TValue(_Cols.Emp_Id))
-            _Sql.Where(New TField("Incoterm_Id"), OperadoresFiltros.I, New TValue(_Cols.Incoterm_Id))
+            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Sql.Where(New TField("Incoterm_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Incoterm_Id))
             If _Sql.Execute = True Then
                 Return True
             Else
@@ -72,8 +72,8 @@ Public Class TIncoterm
         Try
             _Sql = New TDelete(_Transaccion.Conexion)
             _Sql.Table = "Incoterm"
-            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.I, New TValue(_Cols.Emp_Id))
-            _Sql.Where(New TField("Incoterm_Id"), OperadoresFiltros.I, New TValue(_Cols.Incoterm_Id))
+            _Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Sql.Where(New TField("Incoterm_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Incoterm_Id))
             If _Sql.Execute = True Then
                 Return True
             Else
@@ -95,8 +95,8 @@ Public Class TIncoterm
             _Sql.Selected(New TField("A", "Incoterm_Id"))
             _Sql.Selected(New TField("A", "Incoterm_Nombre"))
             _Sql.From(New TFrom("Incoterm", "A", True))
-            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.I, New TValue(_Cols.Emp_Id))
-            _Sql.Where(New TField("A", "Incoterm_Id"), OperadoresFiltros.I, New TValue(_Cols.Incoterm_Id))
+            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Sql.Where(New TField("A", "Incoterm_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Incoterm_Id))
             If _Sql.Open = True Then
                 If _Sql.RowCount > 0 Then
                     _Eof = False
@@ -129,12 +129,12 @@ Public Class TIncoterm
             _Sql.Selected(New TField("A", "Incoterm_Nombre", "Nombre"))
             _Sql.From(New TFrom("Incoterm", "A", True))
             ' The company comes from Param here, not from Col.
-            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.I, New TValue(Param.Empresa))
+            _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any other filter type lists every term of the company.
             If Param.TipoFiltro = TParam.Id Then
-                _Sql.Where(New TField("A", "Incoterm_Id"), OperadoresFiltros.I, New TValue(Param.Id))
+                _Sql.Where(New TField("A", "Incoterm_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _Sql.Where(New TField("A", "Incoterm_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                _Sql.Where(New TField("A", "Incoterm_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If _Sql.Open = True Then
                 ' An empty result still returns True. Callers must check the end-of-data flag to
@@ -174,7 +174,7 @@ Public Class TIncoterm
         ' company already has 1, 2 and 7, the next is 8.
         _Sql.Selected(New TMax(New TField("A", "Incoterm_Id"), "Maximo"))
         _Sql.From(New TFrom("Incoterm", "A", True))
-        _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.I, New TValue(_Cols.Emp_Id))
+        _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If _Sql.Open Then
             ' MAX over no rows gives NULL. The first term of a company therefore gets 1.
             If IsDBNull(_Sql.Data.Rows(0).Item("Maximo")) Then

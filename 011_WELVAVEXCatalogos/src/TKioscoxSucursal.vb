@@ -111,7 +111,7 @@ Public Class TKioscoxSucursal
                 delete1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' Lista goes in as a field, not a bound value, so it is rebuilt from its
                 ' integer ids before being written into the IN condition, for example "3,7,12".
-                delete1.Where(New TField("Suc_Id"), OperadoresFiltros.In, New TField(ListaEnteros(_Cols.Lista)))
+                delete1.Where(New TField("Suc_Id"), OperadoresFiltros.En, New TField(ListaEnteros(_Cols.Lista)))
 
             End If
 
@@ -197,12 +197,12 @@ Public Class TKioscoxSucursal
 
             ' All joins are inner, so a branch with no matching chain, zone, branch type or
             ' grouping row is left out of the list.
-            Dim Join1 As New TJoin(TTipoJoin.Inner_Join, "Cadena", "C", True)
-            Dim Join2 As New TJoin(TTipoJoin.Inner_Join, "Zona", "Z", True)
-            Dim Join3 As New TJoin(TTipoJoin.Inner_Join, "Tipo_Sucursal", "TP", True)
-            Dim Join4 As New TJoin(TTipoJoin.Inner_Join, "Nivel1", "N1", True)
-            Dim Join5 As New TJoin(TTipoJoin.Inner_Join, "Nivel2", "N2", True)
-            Dim Join6 As New TJoin(TTipoJoin.Inner_Join, "Nivel3", "N3", True)
+            Dim Join1 As New TJoin(TTipoJoin.Inner, "Cadena", "C", True)
+            Dim Join2 As New TJoin(TTipoJoin.Inner, "Zona", "Z", True)
+            Dim Join3 As New TJoin(TTipoJoin.Inner, "Tipo_Sucursal", "TP", True)
+            Dim Join4 As New TJoin(TTipoJoin.Inner, "Nivel1", "N1", True)
+            Dim Join5 As New TJoin(TTipoJoin.Inner, "Nivel2", "N2", True)
+            Dim Join6 As New TJoin(TTipoJoin.Inner, "Nivel3", "N3", True)
 
             Join1.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             Join1.Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("S", "Cadena_Id"))
@@ -288,13 +288,13 @@ Public Class TKioscoxSucursal
 
             ' All joins are inner, so a linked branch is listed only when the branch and each
             ' of its chain, zone, type and grouping rows exist.
-            Dim Join1 As New TJoin(TTipoJoin.Inner_Join, "Sucursal", "S", True)
-            Dim Join2 As New TJoin(TTipoJoin.Inner_Join, "Cadena", "C", True)
-            Dim Join3 As New TJoin(TTipoJoin.Inner_Join, "Zona", "Z", True)
-            Dim Join4 As New TJoin(TTipoJoin.Inner_Join, "Tipo_Sucursal", "TP", True)
-            Dim Join5 As New TJoin(TTipoJoin.Inner_Join, "Nivel1", "N1", True)
-            Dim Join6 As New TJoin(TTipoJoin.Inner_Join, "Nivel2", "N2", True)
-            Dim Join7 As New TJoin(TTipoJoin.Inner_Join, "Nivel3", "N3", True)
+            Dim Join1 As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
+            Dim Join2 As New TJoin(TTipoJoin.Inner, "Cadena", "C", True)
+            Dim Join3 As New TJoin(TTipoJoin.Inner, "Zona", "Z", True)
+            Dim Join4 As New TJoin(TTipoJoin.Inner, "Tipo_Sucursal", "TP", True)
+            Dim Join5 As New TJoin(TTipoJoin.Inner, "Nivel1", "N1", True)
+            Dim Join6 As New TJoin(TTipoJoin.Inner, "Nivel2", "N2", True)
+            Dim Join7 As New TJoin(TTipoJoin.Inner, "Nivel3", "N3", True)
 
             Join1.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("KXS", "Emp_id"))
             Join1.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TField("KXS", "Suc_id"))

@@ -162,7 +162,7 @@ Public Class TLDControlDBLocal
             ' Param.Id is matched against Control_Version here, not against the row id, and the
             ' rows come back sorted by Control_Orden.
             Query.Where(New WELVAVEX.AccesoDatos.TField("Control_Version"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
-            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Control_Orden"), TipoOrden.Asc)
+            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Control_Orden"), TipoOrden.Ascendente)
 
             If Query.Open Then
                 ' An empty result still returns True; callers tell it apart by Eof.
@@ -209,7 +209,7 @@ Public Class TLDControlDBLocal
                 .WhereOR(True, New TWhere(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(0)), New TWhere(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Param.Caja)))
                 ' Scripts come back in Consecutivo order, which is the order they are listed to
                 ' run.
-                .OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Consecutivo"), TipoOrden.Asc)
+                .OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Consecutivo"), TipoOrden.Ascendente)
             End With
 
             If Query.Open Then

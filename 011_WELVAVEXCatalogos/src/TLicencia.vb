@@ -53,12 +53,12 @@ Public Class TLicencia : Inherits TManagerTable
 
             ' Any other TipoFiltro leaves the query unfiltered and returns every licence.
             If Param.TipoFiltro = TParam.ParamTipo Then
-                _Sql.Where(New TField("A", "Licencia"), OperadoresFiltros.opIN, New TConjunto(Param.Empresa))
+                _Sql.Where(New TField("A", "Licencia"), OperadoresFiltros.En, New TConjunto(Param.Empresa))
             ElseIf Param.TipoFiltro = TParam.Sucursal Then
-                _Sql.Where(New TField("A", "Sucursal"), OperadoresFiltros.opEqual, New TValue(Param.Sucursal))
+                _Sql.Where(New TField("A", "Sucursal"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
-            _Sql.OrdenBy(New TField("A", "Empresa"), TipoOrden.Asc)
-            _Sql.OrdenBy(New TField("A", "Sucursal"), TipoOrden.Asc)
+            _Sql.OrdenBy(New TField("A", "Empresa"), TipoOrden.Ascendente)
+            _Sql.OrdenBy(New TField("A", "Sucursal"), TipoOrden.Ascendente)
 
             If _Sql.Open() Then
                 For Each row As DataRow In _Sql.Data.Rows
@@ -97,16 +97,16 @@ Public Class TLicencia : Inherits TManagerTable
 
         Try
 
-            Dim _Join As New TJoin(TTipoJoin.JoinLeft, "LDLIC_Licencia", "C", True)
-            _Join.Where(New TField("C", "Empresa"), OperadoresFiltros.opEqual, New TField("B", "Emp_Id"))
-            _Join.Where(New TField("C", "Sucursal"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "LDLIC_Licencia", "C", True)
+            _Join.Where(New TField("C", "Empresa"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Join.Where(New TField("C", "Sucursal"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Dim ljoin As New TJoin(TTipoJoin.JoinInner, "Sucursal", "B", True)
-            ljoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opEqual, New TField("A", "Emp_Id"))
+            Dim ljoin As New TJoin(TTipoJoin.Inner, "Sucursal", "B", True)
+            ljoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
-            Dim ljpermiso As New TJoin(TTipoJoin.JoinInner, "Seg_Sucursal_x_Usuario", "D", True)
-            ljpermiso.Where(New TField("D", "Emp_Id"), OperadoresFiltros.opEqual, New TField("B", "Emp_Id"))
-            ljpermiso.Where(New TField("D", "Suc_Id"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
+            Dim ljpermiso As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "D", True)
+            ljpermiso.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            ljpermiso.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
             Dim _Sql As New TQuery(_Transaccion.Conexion)
             ' Branches with no licence still come through the left join, and TIsNull turns
@@ -123,10 +123,10 @@ Public Class TLicencia : Inherits TManagerTable
             ' The licence join is added after B because its conditions refer to B's columns.
             _Sql.From(_Join)
 
-            _Sql.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.opEqual, New TValue(pUsuarioId))
+            _Sql.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(pUsuarioId))
 
-            _Sql.OrdenBy(New TField("B", "Emp_Id"), TipoOrden.Asc)
-            _Sql.OrdenBy(New TField("B", "Suc_Nombre"), TipoOrden.Asc)
+            _Sql.OrdenBy(New TField("B", "Emp_Id"), TipoOrden.Ascendente)
+            _Sql.OrdenBy(New TField("B", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If _Sql.Open() Then
                 For Each row As DataRow In _Sql.Data.Rows
@@ -184,7 +184,7 @@ Public Class TLicencia : Inherits TManagerTable
 
             ' Rows are matched on Licencia alone, so this reassigns that licence to another
             ' company and branch. True means Execute succeeded, not that a row matched.
-            _Sql.Where(New TField("Licencia"), OperadoresFiltros.opEqual, New TValue(_Cols.Licencia))
+            _Sql.Where(New TField("Licencia"), OperadoresFiltros.Igual, New TValue(_Cols.Licencia))
 
             If Not _Sql.Execute() Then
                 Throw New Exception(_Sql.MSG_Error)
@@ -220,7 +220,7 @@ Public Class TLicencia : Inherits TManagerTable
             _Sql.Selected(New TField("A", "Empresa"))
             _Sql.Selected(New TField("A", "Sucursal"))
             _Sql.From(New TFrom("LDLIC_Licencia", "A", True))
-            _Sql.Where(New TField("Licencia"), OperadoresFiltros.opEqual, New TValue(_Cols.Licencia))
+            _Sql.Where(New TField("Licencia"), OperadoresFiltros.Igual, New TValue(_Cols.Licencia))
 
             If _Sql.Open() Then
 
@@ -262,12 +262,12 @@ Public Class TLicencia : Inherits TManagerTable
             _Sql.Selected(New TField("A", "Sucursal", "Sucursal"))
             _Sql.From(New TFrom("LDLIC_Licencia", "A", True))
             If Param.TipoFiltro = TParam.ParamTipo Then
-                _Sql.Where(New TField("A", "Licencia"), OperadoresFiltros.opIN, New TConjunto(Param.Empresa))
+                _Sql.Where(New TField("A", "Licencia"), OperadoresFiltros.En, New TConjunto(Param.Empresa))
             ElseIf Param.TipoFiltro = TParam.Sucursal Then
-                _Sql.Where(New TField("A", "Sucursal"), OperadoresFiltros.opEqual, New TValue(Param.Sucursal))
+                _Sql.Where(New TField("A", "Sucursal"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
-            _Sql.OrdenBy(New TField("A", "Empresa"), TipoOrden.Asc)
-            _Sql.OrdenBy(New TField("A", "Sucursal"), TipoOrden.Asc)
+            _Sql.OrdenBy(New TField("A", "Empresa"), TipoOrden.Ascendente)
+            _Sql.OrdenBy(New TField("A", "Sucursal"), TipoOrden.Ascendente)
 
             If _Sql.Open() Then
                 ' An empty result still returns True. _Eof is what signals that no rows came
@@ -296,17 +296,17 @@ Public Class TLicencia : Inherits TManagerTable
     Public Function List_Sucursal(ByVal Param As ParamFilter) As Boolean
 
         Try
-            Dim _Join As New TJoin(TTipoJoin.JoinLeft, "LDLIC_Licencia", "C", True)
-            _Join.Where(New TField("C", "Empresa"), OperadoresFiltros.opEqual, New TField("B", "Emp_Id"))
-            _Join.Where(New TField("C", "Sucursal"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "LDLIC_Licencia", "C", True)
+            _Join.Where(New TField("C", "Empresa"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Join.Where(New TField("C", "Sucursal"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
 
-            Dim ljoin As New TJoin(TTipoJoin.JoinInner, "Sucursal", "B", True)
-            ljoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opEqual, New TField("A", "Emp_Id"))
+            Dim ljoin As New TJoin(TTipoJoin.Inner, "Sucursal", "B", True)
+            ljoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
-            Dim ljpermiso As New TJoin(TTipoJoin.JoinInner, "Seg_Sucursal_x_Usuario", "D", True)
-            ljpermiso.Where(New TField("D", "Emp_Id"), OperadoresFiltros.opEqual, New TField("B", "Emp_Id"))
-            ljpermiso.Where(New TField("D", "Suc_Id"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
+            Dim ljpermiso As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "D", True)
+            ljpermiso.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            ljpermiso.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
             Dim _Sql As New TQuery(_Transaccion.Conexion)
             _Sql.Selected(New TIsNull(New TField("C", "Licencia"), New TValue(""), "Licencia"))
@@ -320,10 +320,10 @@ Public Class TLicencia : Inherits TManagerTable
             _Sql.From(ljpermiso)
             _Sql.From(_Join)
 
-            _Sql.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.opEqual, New TValue(Param.Usuario))
+            _Sql.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Usuario))
 
-            _Sql.OrdenBy(New TField("B", "Emp_Id"), TipoOrden.Asc)
-            _Sql.OrdenBy(New TField("B", "Suc_Nombre"), TipoOrden.Asc)
+            _Sql.OrdenBy(New TField("B", "Emp_Id"), TipoOrden.Ascendente)
+            _Sql.OrdenBy(New TField("B", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If _Sql.Open() Then
                 _Eof = (_Sql.RowCount <= 0)
@@ -359,8 +359,8 @@ Public Class TLicencia : Inherits TManagerTable
             lsql.Selected(New TField("Licencia"))
             lsql.From(New TFrom("LDLIC_Licencia", True))
 
-            lsql.Where(New TField("Empresa"), OperadoresFiltros.opEqual, New TValue(pEmpresa))
-            lsql.Where(New TField("Sucursal"), OperadoresFiltros.opEqual, New TValue(pSucursal))
+            lsql.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+            lsql.Where(New TField("Sucursal"), OperadoresFiltros.Igual, New TValue(pSucursal))
 
             If lsql.Open Then
 
@@ -374,12 +374,12 @@ Public Class TLicencia : Inherits TManagerTable
 
                     ' Only the first matching row is used if several licences share the
                     ' company and branch.
-                    lsp.Param(New TValue(lsql.Data.Rows(0).Item("Licencia")), TTipoParamSP.pInput)
+                    lsp.Param(New TValue(lsql.Data.Rows(0).Item("Licencia")), TTipoParamSP.Input)
                     ' Stored procedure parameters are positional, so keep this order: licence,
                     ' company, branch, then the fixed 0.
-                    lsp.Param(New TValue(pEmpresa), TTipoParamSP.pInput)
-                    lsp.Param(New TValue(pSucursal), TTipoParamSP.pInput)
-                    lsp.Param(New TValue(0), TTipoParamSP.pInput)
+                    lsp.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+                    lsp.Param(New TValue(pSucursal), TTipoParamSP.Input)
+                    lsp.Param(New TValue(0), TTipoParamSP.Input)
 
                     If lsp.Execute Then
 

@@ -67,8 +67,8 @@ Public Class TListaPrecios
             Update.SetValue("ListaP_Desde", New TValue(_Cols.Desde))
             Update.SetValue("ListaP_Hasta", New TValue(_Cols.Hasta))
             Update.SetValue("ListaP_Activa", New TValue(_Cols.Activa))
-            Update.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
+            Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Update.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
 
             If Update.Execute() Then
                 Return True
@@ -96,8 +96,8 @@ Public Class TListaPrecios
             Update.SetValue("ListaP_Fec_Actualizacion", New TValue(Now))
             Update.Table = "PV_Lista_Precios_Encabezado"
 
-            Update.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
+            Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Update.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
 
             If Update.Execute Then
                 Return True
@@ -129,8 +129,8 @@ Public Class TListaPrecios
 
             Query.From(New TFrom("PV_Lista_Precios_Encabezado", "A"))
 
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then
@@ -176,11 +176,11 @@ Public Class TListaPrecios
 
             Query.From(New TFrom("PV_Lista_Precios_Encabezado", "A", True))
 
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.param_Codigo Then
-                Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.param_nombre Then
-                Query.Where(New TField("A", "ListaP_Nombre"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "ListaP_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Query.OrdenBy("A", "ListaP_Nombre")
@@ -218,11 +218,11 @@ Public Class TListaPrecios
             Query.Selected(New TField("A", "ListaP_Activa", "Activa"))
             Query.From(New TFrom("PV_Lista_Precios_Encabezado", "A", True))
 
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.param_Codigo Then
-                Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.param_nombre Then
-                Query.Where(New TField("A", "ListaP_Nombre"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "ListaP_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Query.OrdenBy("A", "ListaP_Nombre")
@@ -264,8 +264,8 @@ Public Class TListaPrecios
             Insert.Into("Detalle_Precio_Final", New TField("Detalle_Precio_Final"))
 
             Insert.From(New TFrom("PV_Lista_Precios_Detalle", True))
-            Insert.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Insert.Where(New TField("ListaP_Id"), OperadoresFiltros.opIgual, New TValue(pListaOrigen))
+            Insert.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Insert.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(pListaOrigen))
 
             If Insert.Execute Then
                 Return True
@@ -337,9 +337,9 @@ Public Class TListaPrecios
                     Update.Table = "PV_Lista_Precios_Detalle"
                     Update.SetValue("Detalle_Estado", New TValue("A"))
                     Update.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
-                    Update.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    Update.Where(New TField("ListaP_id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-                    Update.Where(New TField("Articulo_id"), OperadoresFiltros.opIgual, New TValue(row("Id")))
+                    Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    Update.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+                    Update.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(row("Id")))
                     If Not Update.Execute() Then
                         Throw New Exception(Update.MSG_Error)
                     End If
@@ -372,93 +372,93 @@ Public Class TListaPrecios
 
             'Primero Ejecutamos el UPDATE de los Articulos Repetidos 
 
-            Dim JoinSubCat1 As New TJoin(TTipoJoin.jLeft, "SubCategoria_Articulo", "B1", True)
+            Dim JoinSubCat1 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "B1", True)
             ' Alias chain: A1 is the category, B1 to E1 are subcategory levels 1 to 4. Each level
             ' joins its parent on every ancestor key, so a subcategory only matches under its own
             ' category path.
-            JoinSubCat1.Where(New TField("A1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-            JoinSubCat1.Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
+            JoinSubCat1.Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+            JoinSubCat1.Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
 
-            Dim JoinSubCat2 As New TJoin(TTipoJoin.jLeft, "SubCategoria2_Articulo", "C1", True)
-            JoinSubCat2.Where(New TField("C1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-            JoinSubCat2.Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
-            JoinSubCat2.Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "SubCategoria_Id"))
+            Dim JoinSubCat2 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "C1", True)
+            JoinSubCat2.Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+            JoinSubCat2.Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+            JoinSubCat2.Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
 
-            Dim JoinSubCat3 As New TJoin(TTipoJoin.jLeft, "SubCategoria3_Articulo", "D1", True)
-            JoinSubCat3.Where(New TField("D1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C1", "Emp_Id"))
-            JoinSubCat3.Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "Categoria_Id"))
-            JoinSubCat3.Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria_Id"))
-            JoinSubCat3.Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria2_Id"))
+            Dim JoinSubCat3 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "D1", True)
+            JoinSubCat3.Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+            JoinSubCat3.Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+            JoinSubCat3.Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+            JoinSubCat3.Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
 
-            Dim JoinSubCat4 As New TJoin(TTipoJoin.jLeft, "SubCategoria4_Articulo", "E1", True)
-            JoinSubCat4.Where(New TField("E1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D1", "Emp_Id"))
-            JoinSubCat4.Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "Categoria_Id"))
-            JoinSubCat4.Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria_Id"))
-            JoinSubCat4.Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria2_Id"))
-            JoinSubCat4.Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria3_Id"))
+            Dim JoinSubCat4 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "E1", True)
+            JoinSubCat4.Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+            JoinSubCat4.Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+            JoinSubCat4.Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+            JoinSubCat4.Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+            JoinSubCat4.Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
 
-            Dim JoinArticulo As New TJoin(TTipoJoin.jLeft, "Articulo", "A", True)
+            Dim JoinArticulo As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             ' The item is tied to the deepest level in use, from 2 to 5. Any other value adds no
             ' join condition to JoinArticulo, which leaves the item join unrestricted.
             Select Case Param_General.SubNivelesCategoria
                 Case 5
-                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E1", "Emp_Id"))
-                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "Categoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria2_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria3_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria4_Id"))
+                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id"))
+                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E1", "Categoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria2_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria3_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria4_Id"))
 
                 Case 4
-                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D1", "Emp_Id"))
-                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "Categoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria2_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria3_Id"))
+                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
 
                 Case 3
-                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C1", "Emp_Id"))
-                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "Categoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria2_Id"))
+                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
 
                 Case 2
-                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
-                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "SubCategoria_Id"))
+                    JoinArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                    JoinArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+                    JoinArticulo.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End Select
 
-            Dim JoinProveedor As New TJoin(TTipoJoin.jLeft, "Articulo_x_Proveedor", "B", True)
-            JoinProveedor.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
+            Dim JoinProveedor As New TJoin(TTipoJoin.Left, "Articulo_x_Proveedor", "B", True)
+            JoinProveedor.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             If Not Param.Casas = "Todas" Then
-                JoinArticulo.Where(New TField("A", "Casa_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Casas))
+                JoinArticulo.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
             ' Categorias holds Consecutivo values of the deepest level in use, not Categoria_Id
             ' values.
             If Not Param.Categorias = "Todas" Then
                 Select Case Param_General.SubNivelesCategoria
                     Case 5
-                        JoinArticulo.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 4
-                        JoinArticulo.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 3
-                        JoinArticulo.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 2
-                        JoinArticulo.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        JoinArticulo.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                 End Select
 
             End If
             If Not Param.Articulos = "Todos" Then
-                JoinArticulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                JoinArticulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
             End If
 
             ' Alias C here is the supplier filter, used only in the Update. In the item query
             ' below, alias C is the list's detail table instead.
-            Dim JoinProveedorFiltro As New TJoin(TTipoJoin.jLeft, "Articulo_X_Proveedor", "C", True)
-            JoinProveedorFiltro.Where(New TField("C", "Prov_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Proveedores))
-            JoinProveedorFiltro.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            JoinProveedorFiltro.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+            Dim JoinProveedorFiltro As New TJoin(TTipoJoin.Left, "Articulo_X_Proveedor", "C", True)
+            JoinProveedorFiltro.Where(New TField("C", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
+            JoinProveedorFiltro.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            JoinProveedorFiltro.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' The two branches differ only in that the supplier filter join is added when specific
             ' suppliers are chosen.
@@ -485,14 +485,14 @@ Public Class TListaPrecios
                 End If
                 Update.From(JoinArticulo)
 
-                Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-                Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 If Not Param.Articulos = "Todos" Then
-                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 Else
                     ' All items: the detail row must be one of the items the filters in JoinArticulo keep.
-                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 End If
             Else
                 Update.Table = "PV_Lista_Precios_Detalle"
@@ -514,15 +514,15 @@ Public Class TListaPrecios
                 Update.From(JoinArticulo)
                 Update.From(JoinProveedorFiltro)
 
-                Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-                Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                Update.Where(New TField("B", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 If Not Param.Articulos = "Todos" Then
-                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 Else
                     ' All items: as above, and the item must have one of the chosen suppliers.
-                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
-                    Update.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                    Update.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    Update.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+                    Update.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 End If
             End If
             ' The reactivation runs before the insert. Otherwise rows inserted in the second phase
@@ -539,43 +539,43 @@ Public Class TListaPrecios
             ' Joined to the item on company and Articulo_Id and fixed to list Param.Id. Combined
             ' with the IsNull conditions on C, only items with no detail row in this list are
             ' selected, so nothing is inserted twice.
-            Dim JoinDetalleArticulo As New TJoin(TTipoJoin.jCruzado, "PV_Lista_Precios_Detalle", "C", True)
-            JoinDetalleArticulo.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            JoinDetalleArticulo.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
-            JoinDetalleArticulo.Where(New TField("C", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+            Dim JoinDetalleArticulo As New TJoin(TTipoJoin.Left, "PV_Lista_Precios_Detalle", "C", True)
+            JoinDetalleArticulo.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            JoinDetalleArticulo.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+            JoinDetalleArticulo.Where(New TField("C", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-            Dim JoinDetalleProveedor As New TJoin(TTipoJoin.jCruzado, "PV_Lista_Precios_Detalle", "C", True)
-            JoinDetalleProveedor.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            JoinDetalleProveedor.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
-            JoinDetalleProveedor.Where(New TField("C", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+            Dim JoinDetalleProveedor As New TJoin(TTipoJoin.Left, "PV_Lista_Precios_Detalle", "C", True)
+            JoinDetalleProveedor.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            JoinDetalleProveedor.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
+            JoinDetalleProveedor.Where(New TField("C", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             Dim JItem As New TQuery(_Transaccion.Conexion)
 
-            Dim JoinArticuloItem As New TJoin(TTipoJoin.jLeft, "Articulo", "A", True)
+            Dim JoinArticuloItem As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             Select Case Param_General.SubNivelesCategoria
                 Case 5
-                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E1", "Emp_Id"))
-                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "Categoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria2_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria3_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria4_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E1", "Categoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria2_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria3_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria4_Id"))
 
                 Case 4
-                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D1", "Emp_Id"))
-                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "Categoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria2_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria3_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
                 Case 3
-                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C1", "Emp_Id"))
-                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "Categoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria2_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
                 Case 2
-                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
-                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "SubCategoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                    JoinArticuloItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+                    JoinArticuloItem.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End Select
 
             If Not Param.Proveedores = "Todos" Then
@@ -600,33 +600,33 @@ Public Class TListaPrecios
                 End If
                 JItem.From(JoinArticuloItem)
 
-                JItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+                JItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Not Param.Casas = "Todas" Then
-                    JItem.Where(New TField("A", "Casa_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Casas))
+                    JItem.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
                 End If
                 If Not Param.Categorias = "Todas" Then
                     Select Case Param_General.SubNivelesCategoria
                         Case 5
-                            JItem.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 4
-                            JItem.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 3
-                            JItem.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 2
-                            JItem.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     End Select
                 End If
                 If Not Param.Articulos = "Todos" Then
-                    JItem.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                    JItem.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 End If
                 ' These IsNull tests on alias C keep the items missing from this list's detail.
-                JItem.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIsNull, New TValue(""))
-                JItem.Where(New TField("C", "ListaP_id"), OperadoresFiltros.opIsNull, New TValue(Param.Id))
+                JItem.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
+                JItem.Where(New TField("C", "ListaP_id"), OperadoresFiltros.Es_Nulo, New TValue(Param.Id))
                 JItem.From(JoinDetalleArticulo)
                 JItem.From(New TFrom("Articulo_X_Proveedor", "B", True))
-                JItem.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Proveedores))
-                JItem.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                JItem.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                JItem.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
+                JItem.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                JItem.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             Else
 
                 JItem.Selected(New TField("A", "Articulo_Id", "Id"))
@@ -647,27 +647,27 @@ Public Class TListaPrecios
                 End If
                 JItem.From(JoinArticuloItem)
 
-                JItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+                JItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 If Not Param.Casas = "Todas" Then
-                    JItem.Where(New TField("A", "Casa_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Casas))
+                    JItem.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
                 End If
                 If Not Param.Categorias = "Todas" Then
                     Select Case Param_General.SubNivelesCategoria
                         Case 5
-                            JItem.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 4
-                            JItem.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 3
-                            JItem.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 2
-                            JItem.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                            JItem.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     End Select
                 End If
                 If Not Param.Articulos = "Todos" Then
-                    JItem.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIn, New TConjuntoString(Param.Articulos))
+                    JItem.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 End If
-                JItem.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIsNull, New TValue(""))
-                JItem.Where(New TField("C", "ListaP_id"), OperadoresFiltros.opIsNull, New TValue(Param.Id))
+                JItem.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
+                JItem.Where(New TField("C", "ListaP_id"), OperadoresFiltros.Es_Nulo, New TValue(Param.Id))
                 JItem.From(JoinDetalleArticulo)
             End If
 
@@ -728,9 +728,9 @@ Public Class TListaPrecios
             Update.SetValue("Detalle_Estado", New TValue("I"))
             Update.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
 
-            Update.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("ListaP_id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-            Update.Where(New TField("Articulo_id"), OperadoresFiltros.opIgual, New TValue(pArticuloId))
+            Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Update.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            Update.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
 
             If Update.Execute Then
                 Return True
@@ -761,17 +761,17 @@ Public Class TListaPrecios
             Query.Selected(New TField("A", "Detalle_Precio_Final", "Precio"))
             Query.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
             Query.From(New TFrom("Articulo_Info", "B", True))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            Query.Where(New TField("A", "ListaP_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
-            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_id"))
-            Query.Where(New TField("B", "Articulo_id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_id"))
-            Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
+            Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             If Param.TipoFiltro = TParam.param_nombre Then
-                Query.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                Query.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.param_Codigo Then
                 ' The code filter matches with LIKE through TConjunto, the same way as the name
                 ' filter.
-                Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opLike, New TConjunto(Param.Articulo))
+                Query.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
 
             End If
 
@@ -831,9 +831,9 @@ Public Class TListaPrecios
                 ' Detalle_Precio_Final, so that grid can be edited and passed back here.
                 Update.SetValue("Detalle_Precio_Final", New TValue(Rows("Precio")))
 
-                Update.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                Update.Where(New TField("ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-                Update.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(Rows("Id")))
+                Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Update.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+                Update.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(Rows("Id")))
                 If Not Update.Execute Then
                     Save_Msg(Me, Update.MSG_Error, "Actualizar_Articulo")
                     _MsgError = Update.MSG_Error
@@ -860,22 +860,22 @@ Public Class TListaPrecios
             Query.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
             Query.From(New TFrom("PV_Lista_Precios_Clientes", "B", True))
             Query.From(New TFrom("PV_Lista_Precios_Encabezado", "C", True))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros.opIgual, New TValue(Param.Articulo))
-            Query.Where(New TField("B", "Cliente_id"), OperadoresFiltros.opIgual, New TValue(Param.Cliente))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
+            Query.Where(New TField("B", "Cliente_id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
             ' Both bounds are compared with Param.FechaDesde. A list with Desde 01 and Hasta 31 of
             ' the same month matches any FechaDesde from day 01 to day 31, including both end
             ' days.
-            Query.Where(New TField("C", "ListaP_Desde"), OperadoresFiltros.opMenorIgual, New TValue(Param.FechaDesde))
-            Query.Where(New TField("C", "ListaP_Hasta"), OperadoresFiltros.opMayorIgual, New TValue(Param.FechaDesde))
-            Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
-            Query.Where(New TField("C", "ListaP_Activa"), OperadoresFiltros.opIgual, New TValue(True))
-            Query.Where(New TField("B", "Cliente_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
-            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_id"))
-            Query.Where(New TField("B", "ListaP_id"), OperadoresFiltros.opIgual, New TField("A", "ListaP_id"))
+            Query.Where(New TField("C", "ListaP_Desde"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaDesde))
+            Query.Where(New TField("C", "ListaP_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            Query.Where(New TField("C", "ListaP_Activa"), OperadoresFiltros.Igual, New TValue(True))
+            Query.Where(New TField("B", "Cliente_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("B", "ListaP_id"), OperadoresFiltros.Igual, New TField("A", "ListaP_id"))
 
-            Query.Where(New TField("C", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_id"))
-            Query.Where(New TField("C", "ListaP_id"), OperadoresFiltros.opIgual, New TField("A", "ListaP_id"))
+            Query.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("C", "ListaP_id"), OperadoresFiltros.Igual, New TField("A", "ListaP_id"))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then
@@ -904,9 +904,9 @@ Public Class TListaPrecios
 
             Update.SetValue("Cliente_Estado", New TValue("I"))
             Update.SetValue("Cliente_Fec_Actualizacion", New TValue(Now))
-            Update.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("ListaP_id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-            Update.Where(New TField("Cliente_Id"), OperadoresFiltros.opIgual, New TValue(pDatos))
+            Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Update.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            Update.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(pDatos))
 
             If Update.Execute Then
                 Return True
@@ -959,9 +959,9 @@ Public Class TListaPrecios
                     Update.Table = "PV_Lista_Precios_Clientes"
                     Update.SetValue("Cliente_Estado", New TValue("A"))
                     Update.SetValue("Cliente_Fec_Actualizacion", New TValue(Now))
-                    Update.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    Update.Where(New TField("ListaP_id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-                    Update.Where(New TField("Cliente_Id"), OperadoresFiltros.opIgual, New TValue(row("Id")))
+                    Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    Update.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+                    Update.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(row("Id")))
                     If Not Update.Execute Then
                         Throw New Exception(Update.MSG_Error)
                     End If
@@ -992,11 +992,11 @@ Public Class TListaPrecios
             Query.Selected(New TField("B", "Cliente_Nombre", "Nombre"))
             Query.From(New TFrom("PV_Lista_Precios_Clientes", "A", True))
             Query.From(New TFrom("Cliente", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-            Query.Where(New TField("A", "Cliente_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.opIgual, New TField("A", "Cliente_Id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            Query.Where(New TField("A", "Cliente_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
             If Query.Open Then
                 _Data.Tables.Add(Query.Data)
@@ -1027,8 +1027,8 @@ Public Class TListaPrecios
             Update.SetValue("Detalle_Estado", New TValue("I"))
             Update.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
 
-            Update.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Update.Where(New TField("ListaP_id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
+            Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Update.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
 
             If Update.Execute Then
                 Return True
@@ -1076,9 +1076,9 @@ Public Class TListaPrecios
             Query.Selected(New TField("A", "Emp_Id"))
             Query.Selected(New TField("A", "ListaP_Id"))
             Query.From(New TFrom("PV_Lista_Precios_Clientes", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.opIgual, New TValue(id))
-            Query.Where(New TField("A", "Cliente_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(id))
+            Query.Where(New TField("A", "Cliente_Estado"), OperadoresFiltros.Igual, New TValue("A"))
 
             ' If the first query fails, resultado stays 0 and the customer is treated as absent
             ' from every list.
@@ -1094,9 +1094,9 @@ Public Class TListaPrecios
                     Query.Clear()
                     Query.Selected(New TField("A", "Emp_Id"))
                     Query.From(New TFrom("PV_Lista_Precios_Clientes", "A", True))
-                    Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-                    Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.opIgual, New TValue(id))
+                    Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+                    Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(id))
                     If Query.Open Then
                         If Query.RowCount > 0 Then
                             resultado = 2
@@ -1124,7 +1124,7 @@ Public Class TListaPrecios
 
         Query.Selected(New TMax(New TField("A", "ListaP_Id"), "Maximo"))
         Query.From(New TFrom("PV_Lista_Precios_Encabezado", "A", True))
-        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If Query.Open Then
             If IsDBNull(Query.Data.Rows(0).Item("Maximo")) Then
@@ -1172,9 +1172,9 @@ Public Class TListaPrecios
 
                         If EncontroCliente Then
                             Delete.Table = "PV_Lista_Precios_Clientes"
-                            Delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                            Delete.Where(New TField("ListaP_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.ListaP_Id))
-                            Delete.Where(New TField("Cliente_Id"), OperadoresFiltros.opIgual, New TValue(ValoresBase.Item("Id")))
+                            Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            Delete.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+                            Delete.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(ValoresBase.Item("Id")))
 
                             If Delete.Execute Then
                                 Delete.Clear()
@@ -1211,9 +1211,9 @@ Public Class TListaPrecios
             Dim Query As New TQuery(_Transaccion.Conexion)
             Query.Selected(New TField("A", "Articulo_id"))
             Query.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpId))
-            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.opIgual, New TValue(pListaId))
-            Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticuloId))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            Query.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(pListaId))
+            Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
 
             If Query.Open Then
                 Return If(Query.RowCount > 0, True, False)

@@ -634,7 +634,7 @@ Public Class TListaPreciosCliente
             J.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
             If pParam.Clientes <> "Todos" Then
-                QryUpd.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.contenidoen,
+                QryUpd.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.En,
                                New TConjunto(pParam.Clientes))
             Else
                 QryUpd.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
@@ -643,7 +643,7 @@ Public Class TListaPreciosCliente
             ' A non-empty Filtro is a set of type ids. When it is empty, the Diferente clause
             ' compares Tipo_Id with Filtro itself rather than with a type set.
             If pParam.Filtro <> String.Empty Then
-                QryUpd.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.contenidoen,
+                QryUpd.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.En,
                                New TConjunto(pParam.Filtro))
             Else
                 QryUpd.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Diferente,
@@ -692,17 +692,17 @@ Public Class TListaPreciosCliente
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
                 ' Both Nulo conditions keep only customers with no matching row from the left
                 ' join, meaning never assigned in this company.
-                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Nulo, New TValue(""))
-                .Where(New TField("C", "ListaP_id"), OperadoresFiltros.Nulo, New TValue(""))
+                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
+                .Where(New TField("C", "ListaP_id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                 If pParam.Filtro <> String.Empty Then
-                    .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.contenidoen, New TConjunto(pParam.Filtro))
+                    .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.En, New TConjunto(pParam.Filtro))
                 Else
                     .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Diferente, New TValue(pParam.Filtro))
                 End If
 
                 If pParam.Clientes <> "Todos" Then
-                    .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.contenidoen,
+                    .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En,
                                New TConjunto(pParam.Clientes))
                 Else
                     .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))

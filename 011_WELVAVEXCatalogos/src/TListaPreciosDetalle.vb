@@ -104,9 +104,9 @@ Public Class TListaPreciosDetalle
             pSQL.SetValue("Detalle_Estado", New TValue("A"))
             pSQL.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
 
-            pSQL.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-            pSQL.Where(New TField("ListaP_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.ListaP_Id))
-            pSQL.Where(New TField("Articulo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Articulo_Id))
+            pSQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            pSQL.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            pSQL.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Not pSQL.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, pSQL.MSG_Error, "Modify")
                 Me._MsgError = pSQL.MSG_Error
@@ -129,9 +129,9 @@ Public Class TListaPreciosDetalle
             pSQL.Table = "PV_Lista_Precios_Detalle"
             pSQL.SetValue("Detalle_Estado", New TValue("I"))
             pSQL.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
-            pSQL.Where(New TField("Emp_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-            pSQL.Where(New TField("ListaP_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.ListaP_Id))
-            pSQL.Where(New TField("Articulo_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Articulo_Id))
+            pSQL.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            pSQL.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            pSQL.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If pSQL.Execute() Then
                 Return True
             Else
@@ -158,9 +158,9 @@ Public Class TListaPreciosDetalle
             pSQL.Selected(New TField("A", "Detalle_Desc_Alterna"))
             pSQL.Selected(New TField("A", "Detalle_Precio_Final"))
             pSQL.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
-            pSQL.Where(New TField("Emp_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Emp_Id))
-            pSQL.Where(New TField("ListaP_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.ListaP_Id))
-            pSQL.Where(New TField("Articulo_id"), OperadoresFiltros.operadorIgualQue, New TValue(_Cols.Articulo_Id))
+            pSQL.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            pSQL.Where(New TField("ListaP_id"), OperadoresFiltros.Igual, New TValue(_Cols.ListaP_Id))
+            pSQL.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If pSQL.Open Then
                 If pSQL.RowCount > 0 Then
@@ -202,17 +202,17 @@ Public Class TListaPreciosDetalle
             pSQL.Selected(New TField("A", "Detalle_Precio_Final", "Precio"))
             pSQL.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
             pSQL.From(New TFrom("Articulo_Info", "B", True))
-            pSQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-            pSQL.Where(New TField("A", "ListaP_id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
-            pSQL.Where(New TField("B", "Emp_id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Emp_id"))
-            pSQL.Where(New TField("B", "Articulo_id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Articulo_id"))
-            pSQL.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.operadorIgualQue, New TValue("A"))
+            pSQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            pSQL.Where(New TField("A", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            pSQL.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            pSQL.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
+            pSQL.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             ' A filter type other than Nombre or Id adds no filter on the article.
             If Param.TipoFiltro = TParam.Nombre Then
-                pSQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+                pSQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
                 If Param.TipoFiltro = TParam.Id Then
-                    pSQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.operadorLike, New TConjunto(Param.Articulo))
+                    pSQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 End If
             End If
 
@@ -252,16 +252,16 @@ Public Class TListaPreciosDetalle
             pSQL.Selected(New TField("A", "Detalle_Precio_Final", "Precio"))
             pSQL.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
             pSQL.From(New TFrom("Articulo_Info", "B", True))
-            pSQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Empresa))
-            pSQL.Where(New TField("A", "ListaP_id"), OperadoresFiltros.operadorIgualQue, New TValue(Param.Id))
-            pSQL.Where(New TField("B", "Emp_id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Emp_id"))
-            pSQL.Where(New TField("B", "Articulo_id"), OperadoresFiltros.operadorIgualQue, New TField("A", "Articulo_id"))
-            pSQL.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.operadorIgualQue, New TValue("A"))
+            pSQL.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            pSQL.Where(New TField("A", "ListaP_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+            pSQL.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            pSQL.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
+            pSQL.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             If Param.TipoFiltro = TParam.Nombre Then
-                pSQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.operadorLike, New TConjunto(Param.Nombre))
+                pSQL.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
                 If Param.TipoFiltro = TParam.Id Then
-                    pSQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.operadorLike, New TConjunto(Param.Articulo))
+                    pSQL.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Articulo))
                 End If
             End If
 
@@ -351,8 +351,8 @@ Public Class TListaPreciosDetalle
             pSQL.Table = "PV_Lista_Precios_Detalle"
             pSQL.SetValue("Detalle_Estado", New TValue("I"))
             pSQL.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
-            pSQL.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Me._Cols.Emp_Id))
-            pSQL.Where(New TField("ListaP_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Me._Cols.ListaP_Id))
+            pSQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            pSQL.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.ListaP_Id))
             If Not pSQL.Execute Then
                 Throw New Exception(pSQL.MSG_Error)
             End If
@@ -398,9 +398,9 @@ Public Class TListaPreciosDetalle
                         pUpdate.SetValue("Detalle_Estado", New TValue("A"))
                         pUpdate.SetValue("Detalle_Fec_Actualizacion", New TValue(Now))
 
-                        pUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(lRow.Emp_Id))
-                        pUpdate.Where(New TField("ListaP_Id"), OperadoresFiltros.operadorIgualQue, New TValue(lRow.ListaP_Id))
-                        pUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(lRow.Articulo_Id))
+                        pUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(lRow.Emp_Id))
+                        pUpdate.Where(New TField("ListaP_Id"), OperadoresFiltros.Igual, New TValue(lRow.ListaP_Id))
+                        pUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(lRow.Articulo_Id))
                         If Not pUpdate.Execute Then
                             Throw New Exception(pUpdate.MSG_Error)
                         End If
@@ -428,9 +428,9 @@ Public Class TListaPreciosDetalle
             Dim pSQL As New TQuery(_Transaccion.Conexion)
             pSQL.Selected(New TField("A", "Emp_Id"))
             pSQL.From(New TFrom("PV_Lista_Precios_Detalle", "A", True))
-            pSQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Me._Cols.Emp_Id))
-            pSQL.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.operadorIgualQue, New TValue(Me._Cols.ListaP_Id))
-            pSQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.operadorIgualQue, New TValue(pArticulo_Id))
+            pSQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            pSQL.Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.ListaP_Id))
+            pSQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             If pSQL.Open() Then
                 lResult = (pSQL.RowCount > 0)
             Else

@@ -172,7 +172,7 @@ Public Class TMarca
             If Param.TipoFiltro = TParam.Id Then 'id
                 vQuery.Where(New AccesoDatos.TField("A", "Marca_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then 'Nombre
-                vQuery.Where(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.OperadoresFiltros.Contiene, New AccesoDatos.TConjunto(Param.Nombre))
+                vQuery.Where(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             vQuery.OrdenBy(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.TipoOrden.Ascendente)
@@ -216,7 +216,7 @@ Public Class TMarca
             If Param.TipoFiltro = TParam.Id Then 'id
                 vQuery.Where(New AccesoDatos.TField("A", "Marca_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then 'Nombre
-                vQuery.Where(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.OperadoresFiltros.Contiene, New AccesoDatos.TConjunto(Param.Nombre))
+                vQuery.Where(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             vQuery.OrdenBy(New AccesoDatos.TField("A", "Marca_Nombre"), AccesoDatos.TipoOrden.Ascendente)

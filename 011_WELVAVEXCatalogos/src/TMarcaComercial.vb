@@ -196,14 +196,14 @@ Public Class TMarcaComercial
             ' Any other TipoFiltro leaves only the company filter, which lists every brand of
             ' that company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Table.Where(New TField("A", "Marca_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Table.Where(New TField("A", "Marca_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 Table.Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.ID_Nombre Then
                 ' Matches against the key converted to text with the name appended, so Id 12
                 ' with name "Sur" is searched as "12Sur". This lets one text box find a brand
                 ' by number or name.
-                Table.Where(New TField("convert(varchar,A.Marca_Comercial_Id) + A.Marca_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Table.Where(New TField("convert(varchar,A.Marca_Comercial_Id) + A.Marca_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Results come back sorted by name for every filter type.
@@ -241,7 +241,7 @@ Public Class TMarcaComercial
     '************************************************************************************************
     Function ListKey_Principal(ByVal pSuc_Id As Integer) As Boolean
         Try
-            Dim vJoin As New TJoin(TTipoJoin.Interno, "Marca_Comercial_x_Sucursal", "B", True)
+            Dim vJoin As New TJoin(TTipoJoin.Inner, "Marca_Comercial_x_Sucursal", "B", True)
             vJoin.Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("B", "Marca_Comercial_Id"))
             Dim Table As New TQuery(_Transaccion.Conexion)
             Table.Selected(New TField("A", "Marca_Comercial_Id"))

@@ -170,7 +170,7 @@ Public Class TMoneda
             ' Only one filter applies: by name, by id or by active state. Any other TipoFiltro
             ' returns every currency of the company.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.Entre, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Id"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             ElseIf TParam.Activo = Param.TipoFiltro Then
@@ -210,7 +210,7 @@ Public Class TMoneda
             oS.From(New WELVAVEX.AccesoDatos.TFrom("Moneda", "A", True))
             oS.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.Entre, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Id"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             ElseIf TParam.Activo = Param.TipoFiltro Then
@@ -367,7 +367,7 @@ Public Class TMoneda
             oS.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             oS.Where(New WELVAVEX.AccesoDatos.TField("Moneda_Local"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(False))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.Entre, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Nombre"), _Operador_Log.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 oS.Where(New WELVAVEX.AccesoDatos.TField("A", "Moneda_Id"), _Operador_Log.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If

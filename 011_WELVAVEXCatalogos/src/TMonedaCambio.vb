@@ -208,7 +208,7 @@ Public Class TMonedaCambio
             ' Both sides are compared as AAAAMMDD strings, so any time part of Fecha_Id is
             ' ignored. The rows come back newest first, which makes row 0 the rate in force on
             ' _Cols.Fecha_Id.
-            _Cons_.Where(New TDateTOString(New TField("Fecha_Id"), FormatoFechas.Or_AAAAMMDD), OperadoresFiltros.Menor_o_Igual, New TDateTOString(New TValue(_Cols.Fecha_Id), FormatoFechas.Or_AAAAMMDD))
+            _Cons_.Where(New TDateTOString(New TField("Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TDateTOString(New TValue(_Cols.Fecha_Id), FormatoFechas.YYYYMMdd))
             _Cons_.OrdenBy("A", "Fecha_Id", TipoOrden.Descendente)
             If _Cons_.Open Then
                 If _Cons_.RowCount > 0 Then
@@ -240,7 +240,7 @@ Public Class TMonedaCambio
             Dim _Cons_ As New TQuery(_Transaccion.Conexion)
             '------------------------------------------------
             _Cons_.Selected(New TField("A", "Consecutivo", "Id"))
-            _Cons_.Selected(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.Aplicacion_AAAA_MM_DD, "Fecha"))
+            _Cons_.Selected(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMdd, "Fecha"))
             _Cons_.Selected(New TField("A", "Cambio_Monto", "Cambio"))
             '------------------------------------------------
             _Cons_.From(New TFrom("Moneda_Cambio", "A", True))
@@ -248,7 +248,7 @@ Public Class TMonedaCambio
             _Cons_.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             _Cons_.Where(New TField("Moneda_Id"), OperadoresFiltros.Igual, New TValue(Param.Moneda))
             ' Only rates dated on or after FechaDesde are listed, and no ordering is requested.
-            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.FechaDesde))
+            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
 
             If _Cons_.Open Then
                 ' An empty result still returns True; callers check _Eof. _Cols is reset, so after
@@ -285,7 +285,7 @@ Public Class TMonedaCambio
             '------------------------------------------------
             _Cons_.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             _Cons_.Where(New TField("Moneda_Id"), OperadoresFiltros.Igual, New TValue(Param.Moneda))
-            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.FechaDesde))
+            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             If _Cons_.Open Then
                 ' Fecha_Id is taken as the date's default string form, unlike List, which formats
                 ' it as AAAA_MM_DD.
@@ -322,14 +322,14 @@ Public Class TMonedaCambio
             _Cons.From(New TFrom("Moneda_Cambio", "C", True))
             '-----------------------------------------
             _Cons.Where(New TField("M", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-            _Cons.Where(New TField("M", "Moneda_id"), OperadoresFiltros.Distinto, New TValue(0))
+            _Cons.Where(New TField("M", "Moneda_id"), OperadoresFiltros.Diferente, New TValue(0))
             _Cons.Where(New TField("M", "Moneda_Local"), OperadoresFiltros.Igual, New TValue(False))
 
             _Cons.Where(New TField("C", "emp_id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             _Cons.Where(New TField("C", "Moneda_id"), OperadoresFiltros.Igual, New TField("M", "Moneda_id"))
             ' The subquery selects each currency's newest Fecha_Id, so each currency gives one row
             ' unless two rates share that date.
-            _Cons.Where(New TField("Fecha_Id"), OperadoresFiltros.In, New TConjunto("(  SELECT Max(A.Fecha_Id) FROM Moneda_Cambio A WHERE A.Emp_ID =  M.Emp_id  AND A.Moneda_ID = M.Moneda_id  )"))
+            _Cons.Where(New TField("Fecha_Id"), OperadoresFiltros.En, New TConjunto("(  SELECT Max(A.Fecha_Id) FROM Moneda_Cambio A WHERE A.Emp_ID =  M.Emp_id  AND A.Moneda_ID = M.Moneda_id  )"))
             _Cons.Where(New TField("M", "Moneda_Activa"), OperadoresFiltros.Igual, New TValue(True))
             '------------------------------------------
             _Cons.OrdenBy(New TField("M", "Moneda_Nombre"), TipoOrden.Ascendente)
@@ -427,7 +427,7 @@ Public Class TMonedaCambio
         _Lis_ = Nothing
         Try
 
-            Dim _Join As New TJoin(TTipoJoin.Fuerte, "Moneda_Cambio", "MC", True)
+            Dim _Join As New TJoin(TTipoJoin.Inner, "Moneda_Cambio", "MC", True)
             With _Join
                 .Where(New TField("M", "Emp_Id"), OperadoresFiltros.Igual, New TField("MC", "Emp_Id"))
                 .Where(New TField("M", "Moneda_Id"), OperadoresFiltros.Igual, New TField("MC", "Moneda_Id"))
@@ -446,7 +446,7 @@ Public Class TMonedaCambio
                 .Where(New TField("M", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("M", "Moneda_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Moneda_Id))
                 .Where(New TField("M", "Moneda_Activa"), OperadoresFiltros.Igual, New TValue(True))
-                .Where(New TField("MC", "Fecha_Id"), OperadoresFiltros.In, New TConjunto("(Select Max(MC.Fecha_Id) From dbo.Moneda_Cambio MC Where MC.Emp_Id = M.Emp_Id And MC.Moneda_Id = M.Moneda_Id)"))
+                .Where(New TField("MC", "Fecha_Id"), OperadoresFiltros.En, New TConjunto("(Select Max(MC.Fecha_Id) From dbo.Moneda_Cambio MC Where MC.Emp_Id = M.Emp_Id And MC.Moneda_Id = M.Moneda_Id)"))
                 If .Open Then
                     _Lis_ = DirectCast(.Data.Rows, IEnumerable).Cast(Of Object).Select(Function(A) New TRegMoneda With {.Moneda_Id = A("Id"), .Nombre = A("Nombre"), .Simbolo = A("Simbolo"), .Moneda_Cambio = A("Cambio")}).ToList()
                 Else
@@ -496,7 +496,7 @@ Public Class TMonedaCambio
 
             _Cons_.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             _Cons_.Where(New TField("Moneda_Id"), OperadoresFiltros.Igual, New TValue(pMoneda_Id))
-            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.Menor_o_Igual, New TValue(pFecha))
+            _Cons_.Where(New TField("Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(pFecha))
 
             _Cons_.OrdenBy("A", "Fecha_Id", TipoOrden.Descendente)
 

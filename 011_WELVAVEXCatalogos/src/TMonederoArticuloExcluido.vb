@@ -216,7 +216,7 @@ Public Class TMonederoArticuloExcluido
             Dim _Lst As New List(Of TRegMonederoPlanArticuloExcluido)
             ' This is a left join, so an exclusion still appears when its product has no matching
             ' Articulo row for the same company.
-            Dim _TblDetalle As New TJoin(TTipoJoin.Izquierda, "Articulo", "B", True)
+            Dim _TblDetalle As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
             With _TblDetalle
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))

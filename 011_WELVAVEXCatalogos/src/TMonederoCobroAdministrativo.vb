@@ -204,7 +204,7 @@ Inherits TManagerTable
 
                If Param.TipoFiltro = TParam.Nombre Then
 
-                   .Where(New TField("Cobro_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                   .Where(New TField("Cobro_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
                ElseIf Param.TipoFiltro = TParam.Codigo Then
 
@@ -264,7 +264,7 @@ Inherits TManagerTable
 
                If Param.TipoFiltro = TParam.Nombre Then
 
-                   .Where(New TField("Cobro_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                   .Where(New TField("Cobro_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
                ElseIf Param.TipoFiltro = TParam.Codigo Then
 
@@ -330,12 +330,12 @@ Inherits TManagerTable
                End Try
            End Using
 
-           Dim ObjJoin1 As New TJoin(TTipoJoin.InnerJoin, "Monedero_Cobro_Administrativo_Detalle", "B", True)
+           Dim ObjJoin1 As New TJoin(TTipoJoin.Inner, "Monedero_Cobro_Administrativo_Detalle", "B", True)
            With ObjJoin1
                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                .Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, New TField("B", "Monedero_Id"))
            End With
-           Dim ObjJoin2 As New TJoin(TTipoJoin.InnerJoin, "Monedero_Cobro_Administrativo", "C", True)
+           Dim ObjJoin2 As New TJoin(TTipoJoin.Inner, "Monedero_Cobro_Administrativo", "C", True)
            With ObjJoin2
                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                .Where(New TField("B", "Cobro_Id"), OperadoresFiltros.Igual, New TField("C", "Cobro_Id"))
@@ -362,7 +362,7 @@ Inherits TManagerTable
                ' above zero, enter the work table.
                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa_Id))
                .Where(New TField("B", "Cobro_Id"), OperadoresFiltros.Igual, New TValue(pCobroId))
-               .Where(New TField("A", "MonederoTarj_Saldo"), OperadoresFiltros.MayorQueCero, New TValue(0))
+               .Where(New TField("A", "MonederoTarj_Saldo"), OperadoresFiltros.Mayor, New TValue(0))
 
                If Not .Execute Then
                    Throw New Exception(.MSG_Error)
@@ -396,7 +396,7 @@ Inherits TManagerTable
 
                .From(New TFrom(TablaTempMon, "A", True))
                ' Cards whose applied amount is 0 get no movement.
-               .Where(New TField("A", "Cobro_Monto_Aplicar"), OperadoresFiltros.MayorQueCero, New TValue(0))
+               .Where(New TField("A", "Cobro_Monto_Aplicar"), OperadoresFiltros.Mayor, New TValue(0))
 
 
                If Not .Execute Then

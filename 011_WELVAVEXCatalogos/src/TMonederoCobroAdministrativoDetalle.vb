@@ -67,9 +67,9 @@ Public Class TMonederoCobroAdministrativoDetalle
                 Dim Cmd As New TUpdate(_Transaccion.Conexion)
                 Cmd.Table = "Monedero_Cobro_Administrativo_Detalle"
 
-                Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_id))
-                Cmd.Where(New TField("Cobro_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Cobro_Id))
-                Cmd.Where(New TField("Monedero_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Monedero_Id))
+                Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                Cmd.Where(New TField("Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
+                Cmd.Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))
                 If Cmd.Execute() Then
 
                     Return True
@@ -100,9 +100,9 @@ Public Class TMonederoCobroAdministrativoDetalle
                 Cmd.Table = "Monedero_Cobro_Administrativo_Detalle"
 
                 ' Removes only rows that match all three key values held in Col.
-                Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_id))
-                Cmd.Where(New TField("Cobro_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Cobro_Id))
-                Cmd.Where(New TField("Monedero_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Monedero_Id))
+                Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                Cmd.Where(New TField("Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
+                Cmd.Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))
                 If Cmd.Execute() Then
 
                     Return True
@@ -132,9 +132,9 @@ Public Class TMonederoCobroAdministrativoDetalle
                 Qy.Selected(New TField("A", "Monedero_Id"))
                 Qy.From(New TFrom("Monedero_Cobro_Administrativo_Detalle", "A"))
 
-                Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_id))
-                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Cobro_Id))
-                Qy.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Monedero_Id))
+                Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
+                Qy.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))
                 If Qy.Open Then
 
                     If Qy.RowCount > 0 Then
@@ -177,9 +177,9 @@ Public Class TMonederoCobroAdministrativoDetalle
                 Qy.Selected(New TField("A", "Monedero_Id"))
                 Qy.From(New TFrom("Monedero_Cobro_Administrativo_Detalle", "A"))
 
-                Qy.Where(New TField("A", "Emp_ID"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_id))
-                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Cobro_Id))
-                Qy.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Monedero_Id))
+                Qy.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
+                Qy.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))
                 If Qy.Open Then
 
                     ' Unlike ListKey, an empty result still returns True here. Eof is the only
@@ -226,8 +226,8 @@ Public Class TMonederoCobroAdministrativoDetalle
 
                 Qy.From(New TFrom("Monedero_Cobro_Administrativo_Detalle", "A"))
 
-                Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_id))
-                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Cobro_Id))
+                Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                Qy.Where(New TField("A", "Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
 
                 If Qy.Open Then
 

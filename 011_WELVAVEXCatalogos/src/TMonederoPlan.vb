@@ -296,9 +296,9 @@ Public Class TMonederoPlan
             With _Qry
                 .Selected(New TField("A", "Monedero_id", "Id"))
                 .Selected(New TField("A", "Monedero_Nombre", "Nombre"))
-                .Selected(New TDateTOString(New TField("A", "Monedero_Desde"), FormatoFechas.DD_MM_YYY, "Desde"))
-                .Selected(New TDateTOString(New TField("A", "Monedero_Hasta"), FormatoFechas.DD_MM_YYY, "Hasta"))
-                .Selected(New TDateTOString(New TField("A", "Monedero_Limite_Uso"), FormatoFechas.DD_MM_YYY, "Límite"))
+                .Selected(New TDateTOString(New TField("A", "Monedero_Desde"), FormatoFechas.ddMMYYYY, "Desde"))
+                .Selected(New TDateTOString(New TField("A", "Monedero_Hasta"), FormatoFechas.ddMMYYYY, "Hasta"))
+                .Selected(New TDateTOString(New TField("A", "Monedero_Limite_Uso"), FormatoFechas.ddMMYYYY, "Límite"))
 
                 .From(New TFrom("Monedero_Plan", "A", True))
 
@@ -309,7 +309,7 @@ Public Class TMonederoPlan
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Monedero_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Likes, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 If _Qry.Open Then
@@ -359,7 +359,7 @@ Public Class TMonederoPlan
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Monedero_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Likes, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 If _Qry.Open Then
@@ -482,13 +482,13 @@ Public Class TMonederoPlan
                 ' Today's date is formatted and parsed back to drop the time part. At 15:30 the
                 ' compared value is today at 00:00, so a plan whose Limite_Uso is today still
                 ' qualifies.
-                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
-                .Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.MayorIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                .Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
 
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Monedero_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Likes, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Monedero_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Marca Then
                     .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TConjunto(Param.Id))
                 End If
@@ -720,7 +720,7 @@ Public Class TMonederoPlan
             Dim _Subquery As TJoin
 
 
-            _Subquery = New TJoin(TTipoJoin.Izq, "Monedero_Plan_Categorias", "B", True)
+            _Subquery = New TJoin(TTipoJoin.Left, "Monedero_Plan_Categorias", "B", True)
 
             With _Subquery
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -1384,14 +1384,14 @@ Public Class TMonederoPlan
 
             _Qry.From(New TFrom("Monedero_Plan", "A", True))
             _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-            _Qry.WhereOR(New TValue(pFechaInicio), OperadoresFiltros.MayorIgual, New TField("A", "Monedero_Desde"))
-            _Qry.WhereOR(New TValue(pFechaInicio), OperadoresFiltros.MenorIgual, New TField("A", "Monedero_Hasta"))
+            _Qry.WhereOR(New TValue(pFechaInicio), OperadoresFiltros.MayorOIgual, New TField("A", "Monedero_Desde"))
+            _Qry.WhereOR(New TValue(pFechaInicio), OperadoresFiltros.MenorOIgual, New TField("A", "Monedero_Hasta"))
 
-            _Qry.Where(New TValue(pFechaFinal), OperadoresFiltros.MayorIgual, New TField("A", "Monedero_Desde"))
-            _Qry.WhereOR(New TValue(pFechaFinal), OperadoresFiltros.MenorIgual, New TField("A", "Monedero_Hasta"))
+            _Qry.Where(New TValue(pFechaFinal), OperadoresFiltros.MayorOIgual, New TField("A", "Monedero_Desde"))
+            _Qry.WhereOR(New TValue(pFechaFinal), OperadoresFiltros.MenorOIgual, New TField("A", "Monedero_Hasta"))
 
-            _Qry.WhereOR(New TField("A", "Monedero_Desde"), OperadoresFiltros.MayorIgual, New TValue(pFechaInicio))
-            _Qry.Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MenorIgual, New TValue(pFechaFinal))
+            _Qry.WhereOR(New TField("A", "Monedero_Desde"), OperadoresFiltros.MayorOIgual, New TValue(pFechaInicio))
+            _Qry.Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MenorOIgual, New TValue(pFechaFinal))
 
             If _Qry.Open Then
 
@@ -1402,8 +1402,8 @@ Public Class TMonederoPlan
 
                     _Qry.From(New TFrom("Monedero_Plan", "A", True))
                     _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
-                    _Qry.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MayorIgual, New TValue(pFechaFinal))
-                    _Qry.Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MenorIgual, New TValue(pFechaFinal))
+                    _Qry.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MayorOIgual, New TValue(pFechaFinal))
+                    _Qry.Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MenorOIgual, New TValue(pFechaFinal))
 
                     If _Qry.Open Then
                         If _Qry.RowCount = 0 Then
@@ -1494,26 +1494,26 @@ Public Class TMonederoPlan
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
-            .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
             .Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
-            .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
             .Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
             .Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
             .Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
-            .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Asc)
-            .OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Asc)
-            .OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Asc)
-            .OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Asc)
-            .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Asc)
+            .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If _Qry.Open Then
                 _Eof = _Qry.RowCount <= 0

@@ -255,33 +255,33 @@ Public Class TMonederoPlanArticulo
             ' Category tables chain A1, B1, C1, D1, E1. Each level matches its parent on
             ' Emp_Id and all the parent's ids. The link from the article to a level is added
             ' later, depending on the configured depth.
-            Dim TmpArticulos As New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim TmpArticulos As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             With TmpArticulos
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             End With
-            Dim TmpArticulosCat1 As New TJoin(TTipoJoin.LeftJoin, "Categoria_Articulo", "A1", True)
+            Dim TmpArticulosCat1 As New TJoin(TTipoJoin.Left, "Categoria_Articulo", "A1", True)
             With TmpArticulosCat1
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("A1", "Emp_Id"))
                 .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("A1", "Categoria_Id"))
 
             End With
 
-            Dim TmpArticulosCat2 As New TJoin(TTipoJoin.LeftJoin, "SubCategoria_Articulo", "B1", True)
+            Dim TmpArticulosCat2 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "B1", True)
             With TmpArticulosCat2
                 .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
 
             End With
-            Dim TmpArticulosCat3 As New TJoin(TTipoJoin.LeftJoin, "SubCategoria2_Articulo", "C1", True)
+            Dim TmpArticulosCat3 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "C1", True)
             With TmpArticulosCat3
                 .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
                 .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
                 .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
 
             End With
-            Dim TmpArticulosCat4 As New TJoin(TTipoJoin.LeftJoin, "SubCategoria3_Articulo", "D1", True)
+            Dim TmpArticulosCat4 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "D1", True)
             With TmpArticulosCat4
                 .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
                 .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
@@ -289,7 +289,7 @@ Public Class TMonederoPlanArticulo
                 .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
 
             End With
-            Dim TmpArticulosCat5 As New TJoin(TTipoJoin.LeftJoin, "SubCategoria4_Articulo", "E1", True)
+            Dim TmpArticulosCat5 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "E1", True)
             With TmpArticulosCat5
                 .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
                 .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
@@ -300,10 +300,10 @@ Public Class TMonederoPlanArticulo
 
             ' Added to the update only when a supplier set is given. Prov_Id is restricted
             ' through the set in Param.Proveedores.
-            Dim TmpArticulosProv As New TJoin(TTipoJoin.Normal, "Articulo_X_Proveedor", "C", True)
+            Dim TmpArticulosProv As New TJoin(TTipoJoin.Inner, "Articulo_X_Proveedor", "C", True)
 
             With TmpArticulosProv
-                .Where(New TField("C", "Prov_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Proveedores))
+                .Where(New TField("C", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
@@ -362,20 +362,20 @@ Public Class TMonederoPlanArticulo
                         .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
                 End Select
 
-                If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Casas))
-                If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjuntoString(Param.Articulos))
+                If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
+                If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
                 ' The category filter applies to the Consecutivo of the deepest configured
                 ' level only.
                 If Param.Categorias <> "Todas" Then
                     Select Case Reg.SubNivelesCategoria
                         Case 5
-                            .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                            .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 4
-                            .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                            .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 3
-                            .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                            .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         Case 2
-                            .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                            .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     End Select
                 End If
 
@@ -393,7 +393,7 @@ Public Class TMonederoPlanArticulo
 
             ' Relates article A to rows of this plan with the same company and article, for
             ' the insert query.
-            Dim TmpjMPA As New TJoin(TTipoJoin.Normal, "Monedero_Plan_Articulos", "C", True)
+            Dim TmpjMPA As New TJoin(TTipoJoin.Inner, "Monedero_Plan_Articulos", "C", True)
             With TmpjMPA
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
@@ -401,7 +401,7 @@ Public Class TMonederoPlanArticulo
 
             End With
 
-            Dim TmpjMPA2 As New TJoin(TTipoJoin.Normal, "Monedero_Plan_Articulos", "C", True)
+            Dim TmpjMPA2 As New TJoin(TTipoJoin.Inner, "Monedero_Plan_Articulos", "C", True)
             With TmpjMPA2
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
@@ -414,7 +414,7 @@ Public Class TMonederoPlanArticulo
             ' The FROM here starts at Categoria_Articulo A1 and adds the article last, the
             ' reverse of the update. This join must come after the deepest category alias,
             ' because its conditions point at that alias (E1, D1, C1 or B1).
-            Dim TmpAu As New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim TmpAu As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
 
             Select Case Reg.SubNivelesCategoria
                 Case 5
@@ -462,23 +462,23 @@ Public Class TMonederoPlanArticulo
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
 
-                    If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Casas))
+                    If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
                     If Param.Categorias <> "Todas" Then
                         Select Case Reg.SubNivelesCategoria
                             Case 5
-                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 4
-                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 3
-                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 2
-                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         End Select
                     End If
 
-                    If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjuntoString(Param.Articulos))
-                    .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Distinto, New TValue(""))
-                    .Where(New TField("C", "Monedero_id"), OperadoresFiltros.Distinto, New TValue(Col.Monedero_Id))
+                    If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
+                    .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(""))
+                    .Where(New TField("C", "Monedero_id"), OperadoresFiltros.Diferente, New TValue(Col.Monedero_Id))
 
                     .From(TmpjMPA)
 
@@ -486,7 +486,7 @@ Public Class TMonederoPlanArticulo
                     ' Alias B here is Articulo_X_Proveedor, not the plan rows that B named in
                     ' the update.
                     .From(New TFrom("Articulo_X_Proveedor", "B", True))
-                    .Where(New TField("B", "Prov_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Proveedores))
+                    .Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
                     .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                     .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
@@ -506,23 +506,23 @@ Public Class TMonederoPlanArticulo
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
 
-                    If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Casas))
+                    If Param.Casas <> "Todas" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
                     If Param.Categorias <> "Todas" Then
                         Select Case Reg.SubNivelesCategoria
                             Case 5
-                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 4
-                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 3
-                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                             Case 2
-                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.EnConjunto, New TConjunto(Param.Categorias))
+                                .Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                         End Select
                     End If
 
-                    If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.EnConjunto, New TConjuntoString(Param.Articulos))
-                    .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Distinto, New TValue(""))
-                    .Where(New TField("C", "Monedero_id"), OperadoresFiltros.Distinto, New TValue(_Cols.Monedero_Id))
+                    If Param.Articulos <> "Todos" Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(Param.Articulos))
+                    .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(""))
+                    .Where(New TField("C", "Monedero_id"), OperadoresFiltros.Diferente, New TValue(_Cols.Monedero_Id))
 
                     .From(TmpjMPA)
 

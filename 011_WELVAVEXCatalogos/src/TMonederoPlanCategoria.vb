@@ -74,9 +74,9 @@ Public Class TMonederoPlanCategoria
                 ' Modify and Remove find the row by Consecutivo, which Insert does not write.
                 ' The value has to come from an earlier read such as Lista, which is the only
                 ' query here that selects it.
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
-                .Where(New TField("Monedero_Id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
-                .Where(New TField("Consecutivo"), OperadoresFiltros._Igual, _Cols.Consecutivo)
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
+                .Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
+                .Where(New TField("Consecutivo"), OperadoresFiltros.Igual, _Cols.Consecutivo)
 
             End With
 
@@ -99,9 +99,9 @@ Public Class TMonederoPlanCategoria
             Dim Obj As New TDelete(Me._Transaccion.Conexion)
             With Obj
                 .Table = "Monedero_Plan_Categorias"
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, Me._Cols.Empresa_Id)
-                .Where(New TField("Monedero_Id"), OperadoresFiltros._Igual, Me._Cols.Monedero_Id)
-                .Where(New TField("Consecutivo"), OperadoresFiltros._Igual, Me._Cols.Consecutivo)
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, Me._Cols.Empresa_Id)
+                .Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, Me._Cols.Monedero_Id)
+                .Where(New TField("Consecutivo"), OperadoresFiltros.Igual, Me._Cols.Consecutivo)
             End With
 
             If Obj.Execute Then
@@ -137,9 +137,9 @@ Public Class TMonederoPlanCategoria
 
             Obj.From(New TFrom("Monedero_Plan_Categorias", "A", True))
 
-            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
-            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
-            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, _Cols.Categoria_Id)
+            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
+            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
+            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, _Cols.Categoria_Id)
 
             If Obj.Open Then
                 If Obj.RowCount > 0 Then
@@ -185,10 +185,10 @@ Public Class TMonederoPlanCategoria
 
             Obj.From(New TFrom("Monedero_Plan_Categorias", "A", True))
 
-            Obj.Where(New TField("A", "Emp_ID"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
+            Obj.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
 
-            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
-            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, _Cols.Categoria_Id)
+            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
+            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, _Cols.Categoria_Id)
 
             If Obj.Open Then
                 ' Unlike ListKey, an empty result still returns True. Callers must check _Eof
@@ -237,8 +237,8 @@ Public Class TMonederoPlanCategoria
 
             Obj.From(New TFrom("Monedero_Plan_Categorias", "A", True))
 
-            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
-            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
+            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
+            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
 
             If Obj.Open Then
                 If Obj.RowCount > 0 Then
@@ -289,8 +289,8 @@ Public Class TMonederoPlanCategoria
 
             'Borra detalle anterior
             objDelete.Table = "Monedero_Plan_Categorias"
-            objDelete.Where(New TField("Emp_id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
-            objDelete.Where(New TField("Monedero_id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
+            objDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
+            objDelete.Where(New TField("Monedero_id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
 
 
             ' Throwing sends control to the Catch, where RollBack undoes this delete as well
@@ -369,9 +369,9 @@ Public Class TMonederoPlanCategoria
                 objUpdate.Table = "Monedero_Plan_Categorias"
                 objUpdate.SetValue("Monedero_Porcentaje", pDatos.Porcentaje)
 
-                objUpdate.Where(New TField("Emp_id"), OperadoresFiltros._Igual, _Cols.Empresa_Id)
-                objUpdate.Where(New TField("Monedero_id"), OperadoresFiltros._Igual, _Cols.Monedero_Id)
-                objUpdate.Where(New TField("Categoria_Id"), OperadoresFiltros._Igual, pDatos.Categoria_Id)
+                objUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, _Cols.Empresa_Id)
+                objUpdate.Where(New TField("Monedero_id"), OperadoresFiltros.Igual, _Cols.Monedero_Id)
+                objUpdate.Where(New TField("Categoria_Id"), OperadoresFiltros.Igual, pDatos.Categoria_Id)
 
                 If (objUpdate.Execute = False) Then Throw New Exception(objUpdate.MSG_Error)
 
@@ -404,9 +404,9 @@ Public Class TMonederoPlanCategoria
             Obj.Selected(New TField("A", "Categoria_Id"))
 
             Obj.From(New TFrom("Monedero_Plan_Categorias", "A", True))
-            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, pEmpId)
-            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros._Igual, pMonederoId)
-            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, pCategoriaId)
+            Obj.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, pEmpId)
+            Obj.Where(New TField("A", "Monedero_Id"), OperadoresFiltros.Igual, pMonederoId)
+            Obj.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, pCategoriaId)
 
             If Obj.Open Then
                 Return Obj.RowCount > 0

@@ -181,7 +181,7 @@ Public Class TMonederoPlanCriterio
         Try
             ' A left join keeps criteria whose plan is not found. Their plan name comes back as an
             ' empty string instead of null.
-            Tabla = New TJoin(TTipoJoin.Izq, "Monedero_Plan", "B", True)
+            Tabla = New TJoin(TTipoJoin.Left, "Monedero_Plan", "B", True)
             '-----
             Tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Tabla.Where(New TField("B", "Monedero_id"), OperadoresFiltros.Igual, New TField("A", "Monedero_Criterio_Plan"))
@@ -247,7 +247,7 @@ Public Class TMonederoPlanCriterio
         Try
             resultado = New List(Of TRegMonederoPlanCriterio)
             '-----Define el Join
-            Tabla = New TJoin(TTipoJoin.Izq, "Monedero_Plan", "B", True)
+            Tabla = New TJoin(TTipoJoin.Left, "Monedero_Plan", "B", True)
             '-----
             Tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Tabla.Where(New TField("B", "Monedero_id"), OperadoresFiltros.Igual, New TField("A", "Monedero_Criterio_Plan"))

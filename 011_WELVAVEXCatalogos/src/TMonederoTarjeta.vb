@@ -456,7 +456,7 @@ Public Class TMonederoTarjeta
             objMaster1.From(New TFrom("Monedero_Tarjetas", "A", True))
             objMaster1.From(objRelCliente)
             objMaster1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            objMaster1.Where(New TField("A", "MonederoTarj_Cliente_Id"), OperadoresFiltros.Distinto, New TValue(0))
+            objMaster1.Where(New TField("A", "MonederoTarj_Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
             If Param.TipoFiltro = TParam.iTarjetaCodigo Then
                 objMaster1.WhereOR(New TField("A", "MonederoTarj_Id"), OperadoresFiltros.En, New TConjunto(Param.MonederoTarj_Id))
                 objMaster1.WhereOR(New TField("A", "Monedero_Primer_Nombre"), OperadoresFiltros.En, New TConjunto(Param.MonederoTarj_Id))
@@ -565,8 +565,8 @@ Public Class TMonederoTarjeta
                     objPlan.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
                     ' Compared against today at 00:00 with both bounds inclusive, so the plan must
                     ' have started by today and last until at least today.
-                    objPlan.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.Menor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
-                    objPlan.Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.Mayor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                    objPlan.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                    objPlan.Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
                     If objPlan.Open Then
                         If objPlan.RowCount > 0 Then
                             ' Only the first matching plan row is used.
@@ -631,8 +631,8 @@ Public Class TMonederoTarjeta
             objPlan.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             objPlan.Where(New TField("A", "Monedero_Estado"), OperadoresFiltros.Igual, New TValue(True))
             objPlan.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-            objPlan.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.Menor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
-            objPlan.Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.Mayor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+            objPlan.Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+            objPlan.Where(New TField("A", "Monedero_Limite_Uso"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
 
             If objPlan.Open Then
                 If objPlan.RowCount > 0 Then
@@ -901,7 +901,7 @@ Public Class TMonederoTarjeta
                 ' The window uses the database clock (GETDATE), not the application clock; the
                 ' history table filters on Factura_Fecha_Doc_Origen and the movement table on
                 ' Factura_Fecha.
-                .Where(New TField("MTMHT", "Factura_Fecha_Doc_Origen"), OperadoresFiltros.Mayor_Igual, New TField("", "DATEADD(hh, -24, GetDate())"))
+                .Where(New TField("MTMHT", "Factura_Fecha_Doc_Origen"), OperadoresFiltros.MayorOIgual, New TField("", "DATEADD(hh, -24, GetDate())"))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -924,7 +924,7 @@ Public Class TMonederoTarjeta
                 .From(New TFrom("Monedero_Tarjetas_Mov", "MTM", True))
                 .Where(New TField("MTM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 .Where(New TField("MTM", "MonederoTarj_Id"), OperadoresFiltros.Igual, New TValue(_Cols.MonederoTarj_id))
-                .Where(New TField("MTM", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TField("", "DATEADD(hh, -24, GetDate())"))
+                .Where(New TField("MTM", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TField("", "DATEADD(hh, -24, GetDate())"))
 
                 If .Open Then
                     If .RowCount > 0 Then

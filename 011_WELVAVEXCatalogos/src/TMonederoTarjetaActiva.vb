@@ -164,7 +164,7 @@ Public Class TMonederoTarjetaActiva
 
                 x.Where(New TField("A", "MonederoAct_id"), , New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                x.Where(New TField("A", "MonederoAct_Desc"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                x.Where(New TField("A", "MonederoAct_Desc"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             End If
             If x.Open Then
@@ -238,9 +238,9 @@ Public Class TMonederoTarjetaActiva
                 .Where(New TField("A", "Emp_Id"), , New TValue(Me._Cols.Emp_id))
                 ' Excludes the row being edited; without this every Modify would find its own
                 ' range and be refused.
-                .Where(New TField("A", "MonederoAct_Id"), OperadoresFiltros.Distinto, New TValue(Me._Cols.MonederoAct_id))
-                .WhereOR(New TWhere(New TValue(Me._Cols.Desde), OperadoresFiltros.Mayor_Igual, New TField("A", "MonederoAct_Desde"), Nothing), New TWhere(New TValue(Me._Cols.Desde), OperadoresFiltros.Menor_Igual, New TField("A", "MonederoAct_Hasta"), Nothing), True)
-                .WhereOR(New TWhere(New TValue(Me._Cols.Hasta), OperadoresFiltros.Mayor_Igual, New TField("A", "MonederoAct_Desde"), Nothing), New TWhere(New TValue(Me._Cols.Hasta), OperadoresFiltros.Menor_Igual, New TField("A", "MonederoAct_Hasta"), Nothing), False)
+                .Where(New TField("A", "MonederoAct_Id"), OperadoresFiltros.Diferente, New TValue(Me._Cols.MonederoAct_id))
+                .WhereOR(New TWhere(New TValue(Me._Cols.Desde), OperadoresFiltros.MayorOIgual, New TField("A", "MonederoAct_Desde"), Nothing), New TWhere(New TValue(Me._Cols.Desde), OperadoresFiltros.MenorOIgual, New TField("A", "MonederoAct_Hasta"), Nothing), True)
+                .WhereOR(New TWhere(New TValue(Me._Cols.Hasta), OperadoresFiltros.MayorOIgual, New TField("A", "MonederoAct_Desde"), Nothing), New TWhere(New TValue(Me._Cols.Hasta), OperadoresFiltros.MenorOIgual, New TField("A", "MonederoAct_Hasta"), Nothing), False)
                 If .Open Then
                     Return IIf(x.RowCount = 0, True, False)
                 Else

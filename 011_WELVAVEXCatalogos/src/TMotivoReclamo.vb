@@ -199,7 +199,7 @@ Public Class TMotivoReclamo
             _Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then ' NOMBRE
-                _Tabla.Where(New TField("A", "Motivo_Descripcion"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                _Tabla.Where(New TField("A", "Motivo_Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then '0.CODIGO
                 _Tabla.Where(New TField("A", "Motivo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -326,10 +326,10 @@ Public Class TNauca
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' The name filter uses the Dentro operator with a TConjunto built from
                 ' Param.Nombre, not plain equality.
-                QR.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.Dentro, New TConjunto(Param.Nombre))
+                QR.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
-            QR.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.ASC)
+            QR.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.Ascendente)
 
             If QR.Open Then
                 ' An empty result still returns True. Callers must check _Eof rather than the
@@ -378,10 +378,10 @@ Public Class TNauca
             If Param.TipoFiltro = TParam.Id_String Then
                 QR.Where(New TField("A", "Nauca_Id"), OperadoresFiltros.Igual, New TValue(Param.Id_String))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                QR.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.Dentro, New TConjunto(Param.Nombre))
+                QR.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
-            QR.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.ASC)
+            QR.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.Ascendente)
 
             If QR.Open Then
 

@@ -258,10 +258,10 @@ Public Class TNauca_x_Pais : Inherits TManagerTable
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Ninguno Then
                 SQl.Where(New TField("A", "Nauca_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                SQl.Where(New TField("P", "Pais_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                SQl.Where(New TField("P", "Pais_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            SQl.OrdenBy(New TField("P", "Pais_Nombre"), TipoOrden.ASC)
+            SQl.OrdenBy(New TField("P", "Pais_Nombre"), TipoOrden.Ascendente)
             If SQl.Open Then
                 ' Unlike ListKey, an empty result still returns True. Callers must check _Eof for
                 ' "no rows".
@@ -314,7 +314,7 @@ Public Class TNauca_x_Pais : Inherits TManagerTable
             SQl.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             SQl.Where(New TField("A", "Nauca_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
 
-            SQl.OrdenBy(New TField("P", "Pais_Nombre"), TipoOrden.ASC)
+            SQl.OrdenBy(New TField("P", "Pais_Nombre"), TipoOrden.Ascendente)
             If SQl.Open Then
                 myList = (From A In SQl.Data.Rows
                 Select New TRegNauca_x_Pais With {
@@ -371,10 +371,10 @@ Public Class TNauca_x_Pais : Inherits TManagerTable
                 ' Here the tariff Id is taken from Id_String, not from Id as in List.
                 SQl.Where(New TField("A", "Nauca_Id"), OperadoresFiltros.Igual, New TValue(Param.Id_String))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                SQl.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                SQl.Where(New TField("A", "Nauca_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             ' Rows come back ordered by tariff name, not by country name as in List and Lista.
-            SQl.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.ASC)
+            SQl.OrdenBy(New TField("A", "Nauca_Nombre"), TipoOrden.Ascendente)
             If SQl.Open Then
 
                 ' One record is built per row. Pais_Nombre is not selected here, so it is not set,

@@ -70,8 +70,8 @@ Public Class TNivel1
             Tb.SetValue("Nivel1_Fec_Actualizacion", New TValue(Now))
             ' Both key parts must already be in Col, so Modify changes at most the entry of this
             ' company with this id.
-            Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_id))
-            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Nivel1_id))
+            Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Nivel1_id))
             If Tb.Execute Then
                 Return True
             Else
@@ -96,8 +96,8 @@ Public Class TNivel1
             Tb.Table = "Nivel1"
 
             ' Both key parts are matched, so an id from another company is never deleted.
-            Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_id))
-            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Nivel1_id))
+            Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Nivel1_id))
             If Tb.Execute Then
                 Return True
             Else
@@ -125,8 +125,8 @@ Public Class TNivel1
 
             Tb.From(New TFrom("Nivel1", "A", True))
 
-            Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_id))
-            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Nivel1_id))
+            Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Tb.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Nivel1_id))
 
             If Tb.Open Then
                 If Tb.RowCount > 0 Then
@@ -180,13 +180,13 @@ Public Class TNivel1
             Tb.Selected(New TField("A", "Nivel1_Nombre", Titulo))
 
             Tb.From(New TFrom("Nivel1", "A", True))
-            Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any other filter type lists every entry of the company.
             If Param.TipoFiltro = TParam.Nombre Then
                 ' This matches names that contain the given text, not only exact names.
-                Tb.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+                Tb.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
-                Tb.Where(New TField("A", "Nivel1_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Tb.Where(New TField("A", "Nivel1_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Tb.OrdenBy(New TField("A", "Nivel1_Nombre"), TipoOrden.Ascendente)
 
@@ -235,11 +235,11 @@ Public Class TNivel1
             Tb.Selected(New TField("A", "Nivel1_Nombre", "Nivel"))
 
             Tb.From(New TFrom("Nivel1", "A", True))
-            Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Tb.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+                Tb.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
-                Tb.Where(New TField("A", "Nivel1_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Tb.Where(New TField("A", "Nivel1_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Tb.OrdenBy(New TField("A", "Nivel1_Nombre"), TipoOrden.Ascendente)
 
@@ -271,7 +271,7 @@ Public Class TNivel1
             sql.Selected(New TField("A", "Nivel1_id", "Id"))
             sql.Selected(New TField("A", "Nivel1_Nombre", "Nombre"))
             sql.From(New TFrom("Nivel1", "A", True))
-            sql.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
+            sql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
             ' No matching rows give an empty list, and a failed open gives Nothing. The list has
             ' no name or id filter and no ordering.
@@ -319,7 +319,7 @@ Public Class TNivel1
         Tb.Selected(New TMax(New TField("A", "Nivel1_id"), "Maximo"))
 
         Tb.From(New TFrom("Nivel1", "A", True))
-        Tb.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Emp_id))
+        Tb.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
 
         If Tb.Open Then
             ' MAX over zero rows comes back as DBNull rather than as no row, so the first entry of

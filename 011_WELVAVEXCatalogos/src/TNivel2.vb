@@ -174,7 +174,7 @@ Public Class TNivel2
             ' Only the Nombre and Id filter types add a condition; any other TipoFiltro lists
             ' every row of the company and first-level category.
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Contenga, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
             End If
@@ -226,7 +226,7 @@ Public Class TNivel2
 
 
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Contenga, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
             End If
@@ -270,7 +270,7 @@ Public Class TNivel2
             obj.From(New TFrom("Nivel2", "A", True))
             obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Contenga, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
             End If

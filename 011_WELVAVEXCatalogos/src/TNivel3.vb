@@ -226,7 +226,7 @@ Public Class TNivel3
             ' Objeto filters by a similar name and Clave by exact number. Any other filter type
             ' lists the whole parent.
             If Param.TipoFiltro = TParam.Objeto Then
-                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Clave Then
                 Sql.Where(New TField("A", "Nivel3_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -289,7 +289,7 @@ Public Class TNivel3
             Sql.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
             Sql.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel2))
             If Param.TipoFiltro = TParam.Objeto Then
-                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Clave Then
                 Sql.Where(New TField("A", "Nivel3_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -349,7 +349,7 @@ Public Class TNivel3
             Sql.From(New TFrom("Nivel3", "A", True))
             Sql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Objeto Then
-                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Clave Then
                 Sql.Where(New TField("A", "Nivel3_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -170,7 +170,7 @@ Public Class TNivel4
             Sql.Where(New TField("Nivel3_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel3))
             ' With any other TipoFiltro, every entry under the three parents is listed.
             If Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Nivel4_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -221,7 +221,7 @@ Public Class TNivel4
             Sql.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel2))
             Sql.Where(New TField("Nivel3_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel3))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Nivel4_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -218,8 +218,8 @@ Public Class TNoticias
             If Param.TipoFiltro = TParam.ClaveForanea Then
 
                 Query.Where(New AccesoDatos.TField("A", "Noticias_Activo"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(1))
-                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Inicial")), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor_Igual, New WELVAVEX.AccesoDatos.TValue(Now))
-                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Final")), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor_Igual, New WELVAVEX.AccesoDatos.TValue(Now))
+                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Inicial")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(Now))
+                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Final")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Now))
 
                 Query.Where(New AccesoDatos.TField("B", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_id"))
                 Query.Where(New AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
@@ -234,7 +234,7 @@ Public Class TNoticias
                 Query.Where(New AccesoDatos.TField("A", "Noticias_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New AccesoDatos.TField("A", "Noticias_Descripcion"), WELVAVEX.AccesoDatos.OperadoresFiltros.Like, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                Query.Where(New AccesoDatos.TField("A", "Noticias_Descripcion"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then
@@ -296,8 +296,8 @@ Public Class TNoticias
             If Param.TipoFiltro = TParam.ClaveForanea Then
 
                 Query.Where(New AccesoDatos.TField("A", "Noticias_Activo"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(1))
-                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Inicial")), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor_Igual, New WELVAVEX.AccesoDatos.TValue(Now))
-                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Final")), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor_Igual, New WELVAVEX.AccesoDatos.TValue(Now))
+                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Inicial")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(Now))
+                Query.Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Noticias_Fecha_Final")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Now))
 
                 Query.Where(New AccesoDatos.TField("B", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_id"))
                 Query.Where(New AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
@@ -311,7 +311,7 @@ Public Class TNoticias
                 Query.Where(New AccesoDatos.TField("A", "Noticias_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New AccesoDatos.TField("A", "Noticias_Descripcion"), WELVAVEX.AccesoDatos.OperadoresFiltros.Like, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                Query.Where(New AccesoDatos.TField("A", "Noticias_Descripcion"), WELVAVEX.AccesoDatos.OperadoresFiltros.Parecido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             ' The row mapping reads the alias names given in Selected ("Id", "Noticia",
@@ -518,8 +518,8 @@ Public Class TNoticias
             ' range covers that single date. The columns are converted to strings first, so
             ' _Cols.Fecha_Inicial must be in the same text form for string order to match date
             ' order.
-            Query.Where(New WELVAVEX.AccesoDatos.TConvertToString(New WELVAVEX.AccesoDatos.TField("A", "Noticias_Fecha_Inicial"), "112", "Noticias_Fecha_Inicial", 8), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor_Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Fecha_Inicial))
-            Query.Where(New WELVAVEX.AccesoDatos.TConvertToString(New WELVAVEX.AccesoDatos.TField("A", "Noticias_Fecha_Final"), "112", "Noticias_Fecha_Final", 8), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor_Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Fecha_Inicial))
+            Query.Where(New WELVAVEX.AccesoDatos.TConvertToString(New WELVAVEX.AccesoDatos.TField("A", "Noticias_Fecha_Inicial"), "112", "Noticias_Fecha_Inicial", 8), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Fecha_Inicial))
+            Query.Where(New WELVAVEX.AccesoDatos.TConvertToString(New WELVAVEX.AccesoDatos.TField("A", "Noticias_Fecha_Final"), "112", "Noticias_Fecha_Final", 8), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Fecha_Inicial))
 
             If Query.Open Then
                 _Data.Tables.Add(Query.Data)

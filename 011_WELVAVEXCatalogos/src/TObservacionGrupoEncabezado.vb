@@ -198,7 +198,7 @@ Public Class TObservacionGrupoEncabezado
             ' Any other filter type adds no condition and lists every group of the company.
             If (Param.TipoFiltro = TParam.Nombre) Then
 
-                Query.Where(New TField("A", "Grupo_Observ_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Grupo_Observ_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf (Param.TipoFiltro = TParam.Id) Then
 

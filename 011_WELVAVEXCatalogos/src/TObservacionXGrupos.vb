@@ -296,7 +296,7 @@ Public Class TObservacionXGrupos
             LObsCotum.Where(New TField("AE", "Observ_Id"), OperadoresFiltros.Igual, New TField("AC", "Observ_Id"))
             ' ArtObs_Valor is compared as text, so Observ_Custom_Id is cast to text before the
             ' comparison. For example, a stored value "7" matches custom id 7.
-            LObsCotum.Where(New TField("AE", "ArtObs_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Observ_Custom_Id"), TypeField.Text))
+            LObsCotum.Where(New TField("AE", "ArtObs_Valor"), OperadoresFiltros.Igual, New TCast(New TField("AC", "Observ_Custom_Id"), TypeField.Varchar))
             LSelect.From(LObsCotum)
             '-------FILTROS DE SELECT
             LSelect.Where(New TField("AE", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
@@ -311,7 +311,7 @@ Public Class TObservacionXGrupos
             LExisteObserConsutm.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
             LExisteObserConsutm.Where(New TField("B", "Observ_Id"), OperadoresFiltros.Igual, New TValue(pObservacion))
             ' pCustom goes into a LIKE, so any wildcards it holds are applied as given.
-            LExisteObserConsutm.Where(New TField("A", "Observ_Custom_Nombre"), OperadoresFiltros.Like, New TConjunto(pCustom))
+            LExisteObserConsutm.Where(New TField("A", "Observ_Custom_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pCustom))
             LExisteObserConsutm.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             LExisteObserConsutm.Where(New TField("A", "Observ_Custom_Id"), OperadoresFiltros.Igual, New TField("B", "ArtObs_Valor"))
             LExisteObserConsutm.Where(New TField("AE", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))

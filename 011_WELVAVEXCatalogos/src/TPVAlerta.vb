@@ -222,7 +222,7 @@ Public Class TPVAlerta
             ' TipoFiltro Nombre matches names containing Param.Nombre and Codigo matches one alert id. Any
             ' other value lists every alert of the company.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If
@@ -271,12 +271,12 @@ Public Class TPVAlerta
             object_query.From(New WELVAVEX.AccesoDatos.TFrom("PV_Alerta", "A", True))
             object_query.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                object_query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                object_query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 object_query.Where(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If
             ' Results are sorted by name, which List does not do.
-            object_query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
+            object_query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
             If object_query.Open Then
                 ' Each field is read by the alias given in the select above, so renaming an alias
                 ' there breaks this mapping.
@@ -311,13 +311,13 @@ Public Class TPVAlerta
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
 
                 If Param.Casas <> "Todas" Then
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Casas))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Casas))
                 End If
                 ' Subcategories are filtered only when categories are, so a subcategory list sent
                 ' with Categorias = "Todas" has no effect.
                 If Param.Categorias <> "Todas" Then
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Categorias))
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Subcategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Subcategorias))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Categorias))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Subcategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Subcategorias))
                 End If
             Else
                 ' In this branch an article joined to several providers in Param.Proveedores would
@@ -331,23 +331,23 @@ Public Class TPVAlerta
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
 
                 If Param.Casas <> "Todas" Then
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Casas))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Casas))
                 End If
                 If Param.Categorias <> "Todas" Then
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Categorias))
-                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Subcategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Subcategorias))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Categorias))
+                    Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Subcategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Subcategorias))
                 End If
-                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("B", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Esta_Incluido, New WELVAVEX.AccesoDatos.TConjunto(Param.Proveedores))
+                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("B", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Proveedores))
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
                 Object_Query.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
             End If
 
             ' Only the name filter applies here; TipoFiltro Codigo adds no id filter in this method.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                Object_Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
-            Object_Query.OrdenBy("A", "Articulo_Nombre", AccesoDatos.TipoOrden.ASC)
+            Object_Query.OrdenBy("A", "Articulo_Nombre", AccesoDatos.TipoOrden.Ascendente)
 
 
             If Object_Query.Open Then
@@ -400,7 +400,7 @@ Public Class TPVAlerta
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
                 ListSql.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Articulo))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                ListSql.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Contenido, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
+                ListSql.Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             If ListSql.Open Then
@@ -680,8 +680,8 @@ Public Class TPVAlerta
             Object_Query.Where(New WELVAVEX.AccesoDatos.TField("PV_Alerta_Activa"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pParam.Estado))
             ' Alerts that end today are kept. The date is sent as a yyyyMMdd string, the
             ' unseparated form that SQL Server reads the same way under any language setting.
-            Object_Query.Where(New WELVAVEX.AccesoDatos.TField("PV_Alerta_Fecha_Final"), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor_Igual_Que, New WELVAVEX.AccesoDatos.TValue(DateTime.Now.ToString("yyyyMMdd")))
-            Object_Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
+            Object_Query.Where(New WELVAVEX.AccesoDatos.TField("PV_Alerta_Fecha_Final"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(DateTime.Now.ToString("yyyyMMdd")))
+            Object_Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "PV_Alerta_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
             ' No rows and a failed query both return Nothing rather than an empty list; only the
             ' failure sets _MsgError.
             If Object_Query.Open Then
@@ -1107,11 +1107,11 @@ Public Class TPVAlerta
         ObjectSql.Where(New WELVAVEX.AccesoDatos.TField("E", "Nivel3_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("D", "Nivel3_Id"))
 
         ' Ordering by each level's name keeps branches grouped under their company and levels.
-        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Emp_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
-        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
-        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("C", "Nivel2_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
-        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("D", "Nivel3_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
-        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("E", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
+        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Emp_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("C", "Nivel2_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("D", "Nivel3_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+        ObjectSql.OrdenBy(New WELVAVEX.AccesoDatos.TField("E", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 
         If ObjectSql.Open Then
             _Eof = ObjectSql.RowCount <= 0

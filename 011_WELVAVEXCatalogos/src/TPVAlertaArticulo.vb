@@ -116,8 +116,8 @@ Public Class TPVAlertaArticulo
             Dim ssql As New TQuery(_Transaccion.Conexion)
             ssql.Selected(New TField("PV_Alerta_Articulo_Id"))
             ssql.From(New TFrom("PV_Alerta_Articulo", "A", True))
-            ssql.Where(New TField("A", "PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
-            ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Articulo_Id))
+            ssql.Where(New TField("A", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
+            ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             ' Every matching row id is logged to the deletion log before the delete, because the
             ' ids cannot be read once the rows are gone. If any log insert fails, the exception
@@ -139,8 +139,8 @@ Public Class TPVAlertaArticulo
             Dim com As New TDelete(_Transaccion.Conexion)
             com.Table = "PV_Alerta_Articulo"
 
-            com.Where(New TField("PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
-            com.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Articulo_Id))
+            com.Where(New TField("PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
+            com.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If com.Execute() Then
 
@@ -169,7 +169,7 @@ Public Class TPVAlertaArticulo
             ssql.From(New TFrom("PV_Alerta_Articulo", "A", True))
             ' Only the two key columns are loaded. Articulo_Id is a string. With no rows this
             ' returns an empty list, and on error it returns Nothing.
-            ssql.Where(New TField("PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
+            ssql.Where(New TField("PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
 
             If ssql.Open Then
                 resultado = (From A In ssql.Data.Rows
@@ -230,7 +230,7 @@ Public Class TPVAlertaArticulo
             ssql.Into("Tabla_Fec_Borra", New TValue(Now))
 
             ssql.From(New TFrom("PV_Alerta_Articulo", True))
-            ssql.Where(New TField("PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
+            ssql.Where(New TField("PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
 
             If Not ssql.Execute Then
                 Throw New Exception(ssql.MSG_Error)
@@ -238,7 +238,7 @@ Public Class TPVAlertaArticulo
 
             Dim sDelete As New TDelete(_Transaccion.Conexion)
             sDelete.Table = "PV_Alerta_Articulo"
-            sDelete.Where(New TField("PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
+            sDelete.Where(New TField("PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
 
             If Not sDelete.Execute Then
                 Throw New Exception(sDelete.MSG_Error)
@@ -272,22 +272,22 @@ Public Class TPVAlertaArticulo
                 ssql.From(New TFrom("Articulo_Info", "A", True))
                 ssql.From(New TFrom("Articulo_X_Proveedor", "B", True))
 
-                ssql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pParam.Empresa))
-                If pParam.Casas <> "Todas" Then ssql.Where(New TField("A", "Casa_Id"), OperadoresFiltros._In, New TConjunto(pParam.Casas))
-                If pParam.Marcas <> "Todas" Then ssql.Where(New TField("A", "Marca_Id"), OperadoresFiltros._In, New TConjunto(pParam.Marcas))
+                ssql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                If pParam.Casas <> "Todas" Then ssql.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
+                If pParam.Marcas <> "Todas" Then ssql.Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(pParam.Marcas))
                 If pParam.Categorias <> "Todas" Then
-                    ssql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._In, New TConjunto(pParam.Categorias))
+                    ssql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
                     ' Subcategories are filtered only together with categories. If categories are
                     ' "Todas", Subcategorias is ignored.
-                    ssql.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros._In, New TConjunto(pParam.Subcategorias))
+                    ssql.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Subcategorias))
                 End If
 
-                ssql.Where(New TField("B", "Prov_Id"), OperadoresFiltros._In, New TConjunto(pParam.Proveedores))
-                ssql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-                ssql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+                ssql.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(pParam.Proveedores))
+                ssql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                ssql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
                 ' Product ids are strings, so TConjuntoString is used here instead of TConjunto.
-                If pParam.Articulos <> "Todos" Then ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._In, New TConjuntoString(pParam.Articulos))
+                If pParam.Articulos <> "Todos" Then ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(pParam.Articulos))
             Else
                 ' Sin filtro por Proveedor
 
@@ -297,15 +297,15 @@ Public Class TPVAlertaArticulo
 
                 ssql.From(New TFrom("Articulo", "A", True))
 
-                ssql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pParam.Empresa))
-                If pParam.Casas <> "Todas" Then ssql.Where(New TField("A", "Casa_Id"), OperadoresFiltros._In, New TConjunto(pParam.Casas))
-                If pParam.Marcas <> "Todas" Then ssql.Where(New TField("A", "Marca_Id"), OperadoresFiltros._In, New TConjunto(pParam.Marcas))
+                ssql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                If pParam.Casas <> "Todas" Then ssql.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(pParam.Casas))
+                If pParam.Marcas <> "Todas" Then ssql.Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(pParam.Marcas))
                 If pParam.Categorias <> "Todas" Then
-                    ssql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._In, New TConjunto(pParam.Categorias))
-                    ssql.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros._In, New TConjunto(pParam.Subcategorias))
+                    ssql.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Categorias))
+                    ssql.Where(New TField("A", "Subcategoria_Id"), OperadoresFiltros.En, New TConjunto(pParam.Subcategorias))
                 End If
 
-                If pParam.Articulos <> "Todos" Then ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._In, New TConjuntoString(pParam.Articulos))
+                If pParam.Articulos <> "Todos" Then ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjuntoString(pParam.Articulos))
             End If
 
 
@@ -349,8 +349,8 @@ Public Class TPVAlertaArticulo
             Dim ssql As New TQuery(_Transaccion.Conexion)
             ssql.Selected(New TField("A", "PV_Alerta_Articulo_Id"))
             ssql.From(New TFrom("PV_Alerta_Articulo", "A", True))
-            ssql.Where(New TField("A", "PV_Alerta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Alerta_Id))
-            ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+            ssql.Where(New TField("A", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Alerta_Id))
+            ssql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             If ssql.Open Then
                 retorno = (ssql.RowCount > 0)

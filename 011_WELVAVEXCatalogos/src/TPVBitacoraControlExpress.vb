@@ -101,7 +101,7 @@ Public Class TPVBitacoraControlExpress
 
       Cons.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
       Cons.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-      Cons.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Mayor_Igual, New TField("dateadd(MINUTE,-5,getdate())"))
+      Cons.Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TField("dateadd(MINUTE,-5,getdate())"))
 
       If Cons.Open Then
         If Cons.RowCount > 0 Then

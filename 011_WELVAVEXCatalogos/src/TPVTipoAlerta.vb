@@ -203,7 +203,7 @@ Public Class TPVTipoAlerta
             Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Q1.Where(New TField("A", "PV_Tipo_Alerta_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                Q1.Where(New TField("A", "PV_Tipo_Alerta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Q1.Where(New TField("A", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -244,7 +244,7 @@ Public Class TPVTipoAlerta
 
             Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Q1.Where(New TField("A", "PV_Tipo_Alerta_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                Q1.Where(New TField("A", "PV_Tipo_Alerta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Q1.Where(New TField("A", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

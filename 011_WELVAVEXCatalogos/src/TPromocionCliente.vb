@@ -249,7 +249,7 @@ Public Class TPromocionCliente
 			' A name filter matches with Como and an id filter with equality. Any other TipoFiltro
 			' lists every customer of the campaign.
 			If Param.TipoFiltro = TParam.Nombre Then
-				Sql.Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+				Sql.Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 			ElseIf Param.TipoFiltro = TParam.Id Then
 				Sql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 			End If

@@ -263,21 +263,21 @@ Public Class TPromocionGeneral
 
             lQuery.Selected(New TField("A", "Promocion_Id", "Id"))
             lQuery.Selected(New TField("A", "Promocion_Nombre", "Nombre"))
-            lQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Inicio"), FormatoFechas.LD_Date, "Inicia"))
-            lQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Final"), FormatoFechas.LD_Date, "Finaliza"))
+            lQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Inicio"), FormatoFechas.ddMMYYYY, "Inicia"))
+            lQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Final"), FormatoFechas.ddMMYYYY, "Finaliza"))
 
             lQuery.From(New TFrom("Promocion_Diaria", "A", True))
             lQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                lQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.LIKE, New TConjunto(Param.Nombre))
+                lQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
                 lQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
 
             End If
 
-            lQuery.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.ASC)
+            lQuery.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.Ascendente)
 
             If lQuery.Open Then
                 _Eof = If(lQuery.RowCount > 0, False, True)
@@ -318,14 +318,14 @@ Public Class TPromocionGeneral
             lQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                lQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.LIKE, New TConjunto(Param.Nombre))
+                lQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
                 lQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
 
             End If
 
-            lQuery.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.ASC)
+            lQuery.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.Ascendente)
 
             If lQuery.Open Then
 
@@ -819,26 +819,26 @@ Public Class TPromocionGeneral
 
         lQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Empresa))
         lQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("A", "Emp_Id"))
-        lQuery.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.DISTINTO, New TValue(0))
+        lQuery.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
         lQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_Id"))
         lQuery.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.IGUAL, New TField("B", "Nivel1_Id"))
-        lQuery.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.DISTINTO, New TValue(0))
+        lQuery.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
         lQuery.Where(New TField("D", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("C", "Emp_Id"))
         lQuery.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.IGUAL, New TField("C", "Nivel1_Id"))
         lQuery.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.IGUAL, New TField("C", "Nivel2_Id"))
-        lQuery.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.DISTINTO, New TValue(0))
+        lQuery.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
         lQuery.Where(New TField("E", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("D", "Emp_Id"))
-        lQuery.Where(New TField("E", "Suc_Id"), OperadoresFiltros.DISTINTO, New TValue(0))
+        lQuery.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
         lQuery.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.IGUAL, New TValue(Param.EsCedi))
         lQuery.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.IGUAL, New TField("D", "Nivel1_Id"))
         lQuery.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.IGUAL, New TField("D", "Nivel2_Id"))
         lQuery.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.IGUAL, New TField("D", "Nivel3_Id"))
 
-        lQuery.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.ASC)
-        lQuery.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.ASC)
-        lQuery.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.ASC)
-        lQuery.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.ASC)
-        lQuery.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.ASC)
+        lQuery.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+        lQuery.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+        lQuery.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+        lQuery.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+        lQuery.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
         If lQuery.Open Then
             _Eof = If(lQuery.RowCount > 0, False, True)

@@ -247,10 +247,10 @@ Public Class TPromocionPatrocinador
 
             MyQuery.Selected(New TField("A", "Promocion_Id", "Id"))
             MyQuery.Selected(New TField("A", "Promocion_Nombre", "Nombre"))
-            ' The dates come back as text in the FormatoFechas.LargaAmericana format, for display.
+            ' The dates come back as text in the FormatoFechas.MMddYYYY format, for display.
             ' Lista selects the raw date values instead, because it assigns them to typed fields.
-            MyQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Inicio"), FormatoFechas.LargaAmericana, "Inicia"))
-            MyQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Final"), FormatoFechas.LargaAmericana, "Finaliza"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Inicio"), FormatoFechas.MMddYYYY, "Inicia"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Final"), FormatoFechas.MMddYYYY, "Finaliza"))
             MyQuery.From(New TFrom("Promocion_Patrocinador", "A", True))
 
             MyQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
@@ -258,7 +258,7 @@ Public Class TPromocionPatrocinador
             ' listed.
             If Param.TipoFiltro = TParam.Nombre Then
 
-                MyQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                MyQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
 
@@ -305,7 +305,7 @@ Public Class TPromocionPatrocinador
 
             If Param.TipoFiltro = TParam.Nombre Then
 
-                MyQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                MyQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
 
@@ -575,7 +575,7 @@ Public Class TPromocionPatrocinador
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
 
-                MyQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                MyQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             End If
 
@@ -922,8 +922,8 @@ Public Class TPromocionPatrocinador
             MyQuery.From(New TFrom("Promocion_Patrocinador", True))
             MyQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             MyQuery.Where(New TField("Promocion_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Promocion_Id))
-            MyQuery.Where(New TField("Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(_Cols.Fecha_Final))
-            MyQuery.Where(New TField("Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(_Cols.Fecha_Inicio))
+            MyQuery.Where(New TField("Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(_Cols.Fecha_Final))
+            MyQuery.Where(New TField("Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(_Cols.Fecha_Inicio))
 
             If MyQuery.Open Then
                 _MsgError = ""

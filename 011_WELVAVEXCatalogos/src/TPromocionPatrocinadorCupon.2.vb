@@ -125,7 +125,7 @@ Public Class TPromocionPatrocinadorCuponArticuloCanje
 
             ' A left join keeps links whose item has no Articulo row. Those rows come back
             ' with no item name.
-            Dim Join_Articulo As New TJoin(TTipoJoin.Izq, "Articulo", "B", True)
+            Dim Join_Articulo As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
             Join_Articulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Dim Query As New TQuery(_Transaccion.Conexion)
@@ -322,7 +322,7 @@ Public Class TPromocionPatrocinadorCuponMarcaComercial
 
             ' A left join keeps brand links whose Marca_Comercial row is missing. The name
             ' then comes back empty.
-            Dim Join_Marca As New TJoin(TTipoJoin.Izq, "Marca_Comercial", "B", True)
+            Dim Join_Marca As New TJoin(TTipoJoin.Left, "Marca_Comercial", "B", True)
             Join_Marca.Where(New TField("B", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("A", "Marca_Comercial_Id"))
 
             Dim Query As New TQuery(_Transaccion.Conexion)

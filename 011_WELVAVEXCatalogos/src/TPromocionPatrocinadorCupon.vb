@@ -271,7 +271,7 @@ Public Class TPromocionPatrocinadorCupon
 
             ' Any other filter type lists every promotion of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TValue(Param.Id))
@@ -279,7 +279,7 @@ Public Class TPromocionPatrocinadorCupon
             End If
 
 
-            Query.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.ASC)
+            Query.OrdenBy(New TField("A", "Promocion_Nombre"), TipoOrden.Ascendente)
 
             If Query.Open Then
 
@@ -474,10 +474,10 @@ Public Class TPromocionPatrocinadorCupon
         Dim ClsImagenesxPromocion As New List(Of TRegImagenxPromocion)
 
         Try
-            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinImagenxPromocion = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Formato", "PPCF")
+            Dim ClsJoinImagenxPromocion = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon_Formato", "PPCF")
             ClsJoinImagenxPromocion.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCF", "Promocion_Patrocinador_Cupon_Id"))
 
             Dim ClsPromociones As New TQuery(_Transaccion.Conexion)
@@ -491,12 +491,12 @@ Public Class TPromocionPatrocinadorCupon
             ClsPromociones.Where(New TField("PPC", "Emp_Id"), OperadoresFiltros.igual, New TValue(pParam.Empresa))
             ' The dates are compared with the server's current date as 'yyyy-mm-dd' text (style
             ' 120). Both bounds are inclusive.
-            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Inicio"), OperadoresFiltros.menorigual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Final"), OperadoresFiltros.mayorigual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
             ' The hours are compared with the server's current time as 'hh:mi:ss' text (style
             ' 108). The window only matches when Hora_Inicio is not later than Hora_Final.
-            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Inicio"), OperadoresFiltros.menorigual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Final"), OperadoresFiltros.mayorigual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
 
             ' Dia1 is Monday through to Dia7 being Sunday, so this does not follow the DayOfWeek
             ' numbering, where Sunday is 0. The weekday comes from this machine's clock, while the
@@ -523,7 +523,7 @@ Public Class TPromocionPatrocinadorCupon
             ' listed.
             ClsPromociones.Where(New TField("PPCS", "Suc_Id"), OperadoresFiltros.igual, New TValue(pParam.Sucursal))
 
-            ClsPromociones.OrdenBy(New TField("PPC", "Promocion_Nombre"), TipoOrden.ASC)
+            ClsPromociones.OrdenBy(New TField("PPC", "Promocion_Nombre"), TipoOrden.Ascendente)
 
             If ClsPromociones.Open Then
 
@@ -567,37 +567,37 @@ Public Class TPromocionPatrocinadorCupon
             ' False.
             Dim PromocionId = CInt(pCupon.Split(CChar("-")).GetValue(0).ToString().TrimStart("0"c))
 
-            Dim ClsJoinFacturaDetallexPromocionPatrocinador = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon", "PPC")
+            Dim ClsJoinFacturaDetallexPromocionPatrocinador = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon", "PPC")
             ClsJoinFacturaDetallexPromocionPatrocinador.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPC", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
             ' The coupon's own branch must still be assigned to the promotion. Otherwise the
             ' lookup returns no rows.
             ClsJoinPromocionxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("PPCS", "Suc_Id"))
 
             ' Each redeemable article of the promotion gives its own result row.
-            Dim ClsJoinPromocionxArticulo = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Articulo_Canje", "PPCAC")
+            Dim ClsJoinPromocionxArticulo = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon_Articulo_Canje", "PPCAC")
             ClsJoinPromocionxArticulo.Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCAC", "Promocion_Patrocinador_Cupon_Id"))
 
-            Dim ClsJoinArticulos = New TJoin(TTipoJoin.innerJoin, "Articulo", "A")
+            Dim ClsJoinArticulos = New TJoin(TTipoJoin.Inner, "Articulo", "A")
             ClsJoinArticulos.Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             ClsJoinArticulos.Where(New TField("PPCAC", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_Id"))
 
             ' The article must also have a row for the coupon's branch. That row is where the
             ' price column is read from.
-            Dim ClsJoinArticulosxSucursal = New TJoin(TTipoJoin.innerJoin, "Articulo_x_Sucursal", "AxS")
+            Dim ClsJoinArticulosxSucursal = New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AxS")
             ClsJoinArticulosxSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("AxS", "Emp_Id"))
             ClsJoinArticulosxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("AxS", "Suc_Id"))
             ClsJoinArticulosxSucursal.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("AxS", "Articulo_Id"))
 
             ' The tax joins are left joins, so an article with no taxes still returns a row, with
             ' Impuesto equal to 0.
-            Dim ClsJoinImpuestosxArticulo = New TJoin(TTipoJoin.leftJoin, "Impuesto_Articulo", "IA")
+            Dim ClsJoinImpuestosxArticulo = New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "IA")
             ClsJoinImpuestosxArticulo.Where(New TField("AxS", "Emp_Id"), OperadoresFiltros.igual, New TField("IA", "Emp_Id"))
             ClsJoinImpuestosxArticulo.Where(New TField("AxS", "Articulo_Id"), OperadoresFiltros.igual, New TField("IA", "Articulo_Id"))
 
-            Dim ClsJoinImpuestosxSucursal = New TJoin(TTipoJoin.leftJoin, "Impuesto_Sucursal", "ISU")
+            Dim ClsJoinImpuestosxSucursal = New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "ISU")
             ClsJoinImpuestosxSucursal.Where(New TField("IA", "Emp_Id"), OperadoresFiltros.igual, New TField("ISU", "Emp_Id"))
             ClsJoinImpuestosxSucursal.Where(New TField("IA", "Impuesto_Id"), OperadoresFiltros.igual, New TField("ISU", "Impuesto_Id"))
             ClsJoinImpuestosxSucursal.Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.igual, New TField("ISU", "Suc_Id"))
@@ -605,14 +605,14 @@ Public Class TPromocionPatrocinadorCupon
             ' therefore count as no tax rather than removing the row.
             ClsJoinImpuestosxSucursal.Where(New TField("ISU", "Impuesto_Aplica_Venta"), OperadoresFiltros.igual, New TValue(1))
 
-            Dim ClsJoinImpuestosxClienteExento = New TJoin(TTipoJoin.leftJoin, "Impuesto_Exento_Cliente", "IEC")
+            Dim ClsJoinImpuestosxClienteExento = New TJoin(TTipoJoin.Left, "Impuesto_Exento_Cliente", "IEC")
             ClsJoinImpuestosxClienteExento.Where(New TField("ISU", "Emp_Id"), OperadoresFiltros.igual, New TField("IEC", "Emp_Id"))
             ' The client filter sits in the join condition, not in WHERE. Moving it to WHERE would
             ' drop every row where the client has no exemption.
             ClsJoinImpuestosxClienteExento.Where(New TField("IEC", "Cliente_ID"), OperadoresFiltros.igual, New TValue(pCliente_Id))
             ClsJoinImpuestosxClienteExento.Where(New TField("ISU", "Impuesto_Id"), OperadoresFiltros.igual, New TField("IEC", "Impuesto_Id"))
 
-            Dim ClsJoinImpuestosxTipoClienteExento = New TJoin(TTipoJoin.leftJoin, "Impuesto_Exento_Tipo_Cliente", "IETC")
+            Dim ClsJoinImpuestosxTipoClienteExento = New TJoin(TTipoJoin.Left, "Impuesto_Exento_Tipo_Cliente", "IETC")
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("ISU", "Emp_Id"), OperadoresFiltros.igual, New TField("IETC", "Emp_Id"))
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("IETC", "Tipo_ID"), OperadoresFiltros.igual, New TValue(pTipoCliente_Id))
             ClsJoinImpuestosxTipoClienteExento.Where(New TField("ISU", "Impuesto_Id"), OperadoresFiltros.igual, New TField("IETC", "Impuesto_Id"))
@@ -766,7 +766,7 @@ Public Class TPromocionPatrocinadorCupon
 
         Try
 
-            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.innerJoin, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
+            Dim ClsJoinPromocionxSucursal = New TJoin(TTipoJoin.Inner, "Promocion_Patrocinador_Cupon_Sucursal", "PPCS")
             ClsJoinPromocionxSucursal.Where(New TField("PPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TField("PPCS", "Promocion_Patrocinador_Cupon_Id"))
 
             Dim ClsPromociones As New TQuery(_Transaccion.Conexion)
@@ -789,10 +789,10 @@ Public Class TPromocionPatrocinadorCupon
             ClsPromociones.From(ClsJoinPromocionxSucursal)
 
             ClsPromociones.Where(New TField("PPC", "Emp_Id"), OperadoresFiltros.igual, New TValue(pParam.Empresa))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Inicio"), OperadoresFiltros.menorigual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Final"), OperadoresFiltros.mayorigual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Inicio"), OperadoresFiltros.menorigual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
-            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Final"), OperadoresFiltros.mayorigual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 120)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
+            ClsPromociones.Where(New TField("PPC", "Promocion_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("", "Convert(Varchar(10), GetDate(), 108)"))
 
             Select Case Now.DayOfWeek
                 Case DayOfWeek.Monday
@@ -814,7 +814,7 @@ Public Class TPromocionPatrocinadorCupon
             ClsPromociones.Where(New TField("PPC", "Promocion_Activa"), OperadoresFiltros.igual, New TValue(1))
             ClsPromociones.Where(New TField("PPCS", "Suc_Id"), OperadoresFiltros.igual, New TValue(pParam.Sucursal))
 
-            ClsPromociones.OrdenBy(New TField("PPC", "Promocion_Nombre"), TipoOrden.ASC)
+            ClsPromociones.OrdenBy(New TField("PPC", "Promocion_Nombre"), TipoOrden.Ascendente)
 
             If ClsPromociones.Open Then
 
@@ -861,7 +861,7 @@ Public Class TPromocionPatrocinadorCupon
             ClsTiposClientes.Selected(New TField("PPCTC", "Tipo_Cliente_Id"))
             ClsTiposClientes.From(New TFrom("Promocion_Patrocinador_Cupon_Tipo_Cliente", "PPCTC", True))
             ClsTiposClientes.Where(New TField("PPCTC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TValue(pPromocion_Patrocinador_Cupon_Id))
-            ClsTiposClientes.OrdenBy(New TField("PPCTC", "Tipo_Cliente_Id"), TipoOrden.ASC)
+            ClsTiposClientes.OrdenBy(New TField("PPCTC", "Tipo_Cliente_Id"), TipoOrden.Ascendente)
 
             If ClsTiposClientes.Open Then
                 ClsListadoTiposClientes = ClsTiposClientes.Data.Rows.Cast(Of Object)().Select(Function(D) _
@@ -895,7 +895,7 @@ Public Class TPromocionPatrocinadorCupon
             ClsMarcasComerciales.Selected(New TField("PPCMC", "Marca_Comercial_Id"))
             ClsMarcasComerciales.From(New TFrom("Promocion_Patrocinador_Cupon_Marca_Comercial", "PPCMC", True))
             ClsMarcasComerciales.Where(New TField("PPCMC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TValue(pPromocion_Patrocinador_Cupon_Id))
-            ClsMarcasComerciales.OrdenBy(New TField("PPCMC", "Marca_Comercial_Id"), TipoOrden.ASC)
+            ClsMarcasComerciales.OrdenBy(New TField("PPCMC", "Marca_Comercial_Id"), TipoOrden.Ascendente)
 
             If ClsMarcasComerciales.Open Then
                 ClsListadoMarcasComerciales = ClsMarcasComerciales.Data.Rows.Cast(Of Object)().Select(Function(D) _
@@ -930,7 +930,7 @@ Public Class TPromocionPatrocinadorCupon
             ClsArticulos.Selected(New TField("PPCA", "Factor_Multiplicador"))
             ClsArticulos.From(New TFrom("Promocion_Patrocinador_Cupon_Articulo", "PPCA", True))
             ClsArticulos.Where(New TField("PPCA", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.igual, New TValue(pPromocion_Patrocinador_Cupon_Id))
-            ClsArticulos.OrdenBy(New TField("PPCA", "Articulo_Id"), TipoOrden.ASC)
+            ClsArticulos.OrdenBy(New TField("PPCA", "Articulo_Id"), TipoOrden.Ascendente)
 
             If ClsArticulos.Open Then
                 ClsListadoArticulos = ClsArticulos.Data.Rows.Cast(Of Object)().Select(Function(D) _

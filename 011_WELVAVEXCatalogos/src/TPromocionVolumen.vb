@@ -275,7 +275,7 @@ Public Class TPromocionVolumen
             PQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                PQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                PQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 PQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -325,7 +325,7 @@ Public Class TPromocionVolumen
             PQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                PQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                PQuery.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 PQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -450,7 +450,7 @@ Public Class TPromocionVolumen
             If Param.TipoFiltro = TParam.Codigo Then
                 PQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                PQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                PQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If PQuery.Open Then
                 _Eof = (PQuery.RowCount <= 0)

@@ -140,7 +140,7 @@ Public Class TPromocionVolumenCliente
             Dim qryClientes As New TQuery(_Transaccion.Conexion)
             ' Inner join on both keys: links whose customer row is missing in Cliente are left out
             ' of the result.
-            Dim oJoinCliente As New TJoin(TTipoJoin.INNER_JOIN, "Cliente", "B", True)
+            Dim oJoinCliente As New TJoin(TTipoJoin.Inner, "Cliente", "B", True)
             With oJoinCliente
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("B", "Cliente_Id"))

@@ -180,10 +180,10 @@ Public Class TPromocionVolumenRango
             'Identificar la tabla
             _sQuery.From(New TFrom("Promocion_Volumen_Rango", "A", True))
             'Filtrar
-            _sQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-            _sQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros._Igual, New TValue(pPromocion_Id))
+            _sQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _sQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(pPromocion_Id))
             'Ordenar
-            _sQuery.OrdenBy(New TField("A", "Rango_Cantidad"), TipoOrden._ASC)
+            _sQuery.OrdenBy(New TField("A", "Rango_Cantidad"), TipoOrden.Ascendente)
             ' Nothing means the query could not open, while an empty list means the promotion
             ' has no ranges. An exception also gives Nothing, with the message in _MsgError.
             If _sQuery.Open Then
@@ -218,9 +218,9 @@ Public Class TPromocionVolumenRango
 
             _sDelete.Table = "Promocion_Volumen_Rango"
             ' All three key columns are required so only the one range held in Col is deleted.
-            _sDelete.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Col.Emp_Id))
-            _sDelete.Where(New TField("Promocion_Id"), OperadoresFiltros._Igual, New TValue(Col.Promocion_Id))
-            _sDelete.Where(New TField("Rango_Id"), OperadoresFiltros._Igual, New TValue(Col.Rango_Id))
+            _sDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+            _sDelete.Where(New TField("Promocion_Id"), OperadoresFiltros.Igual, New TValue(Col.Promocion_Id))
+            _sDelete.Where(New TField("Rango_Id"), OperadoresFiltros.Igual, New TValue(Col.Rango_Id))
 
             ' Remaining ranges are not renumbered. Because numbering uses the current maximum,
             ' deleting the highest range lets its number be given out again, for example
@@ -263,8 +263,8 @@ Public Class TPromocionVolumenRango
         _sQuery.From(New TFrom("Promocion_Volumen_Rango", "A", True))
         ' The filters read _Cols, so Emp_Id and Promocion_Id must be set before this is
         ' called.
-        _sQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-        _sQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Promocion_Id))
+        _sQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        _sQuery.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Id))
         If _sQuery.Open Then
             If IsDBNull(_sQuery.Data.Rows(0).Item("Maximo")) Then
                 Return 1

@@ -188,7 +188,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
                 Consulta.Where(New TField("A", "DefDesc_Id"), , New TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "DefDesc_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "DefDesc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Consulta.Open Then
@@ -236,7 +236,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
                 Consulta.Where(New TField("A", "DefDesc_Id"), , New TValue(Param.Id))
 
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "DefDesc_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "DefDesc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Consulta.Open Then
@@ -304,7 +304,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
             ' with 4 percent gives 2.5 * 4 = 10. A null percentage makes the product null, and
             ' the IsNull below turns it into 0.
             Dim Cal_Monto = New TExpOperation(New TValue(pMonto_Unidad / 100), _
-                                    OperacionExp.Producto, _
+                                    OperacionExp.Mult, _
                                     New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
 
             'Definicion del primer join en la consulta
@@ -315,8 +315,8 @@ Public Class TProvDefDescuento : Inherits TManagerTable
             BJoin.Where(New TField("B", "Agencia_Id"), , New TValue(pAgencia_Id))
             BJoin.Where(New TField("B", "Articulo_Id"), , New TValue(pArticulo_Id))
             ' Both ends of the window are inclusive and compared with the local clock.
-            BJoin.Where(New TField("B", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenororIgual, New TValue(Now))
-            BJoin.Where(New TField("B", "Detalle_Fecha_Final"), OperadoresFiltros.MayororIgual, New TValue(Now))
+            BJoin.Where(New TField("B", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            BJoin.Where(New TField("B", "Detalle_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
             'Definicion del segundo join en la consulta
             Dim CJoin As New TJoin(TTipoJoin.Inner, "Proveedor_Descuento_Calculo", "C", True)
@@ -332,25 +332,25 @@ Public Class TProvDefDescuento : Inherits TManagerTable
 
             ' The select list here and in Consulta2 must match column for column, in the same
             ' order and types, or the UNION fails. Change both together.
-            Consulta.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int32, "Emp_Id"))
-            Consulta.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int32, "Suc_Id"))
+            Consulta.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int, "Emp_Id"))
+            Consulta.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int, "Suc_Id"))
             Consulta.Selected(New TValue(0, "Orden_Id"))
-            Consulta.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int32, "Detalle_Id"))
+            Consulta.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int, "Detalle_Id"))
             Consulta.Selected(New TValue(pArticulo_Id, "Articulo_Id"))
             Consulta.Selected(New TField("A", "DefDesc_Id", "Id"))
             Consulta.Selected(New TField("A", "DefDesc_Nombre", "Nombre"))
             Consulta.Selected(Cal_Porce)
 
-            Consulta.Selected(New TCast(New TIsNull(Cal_Monto, New TValue(0)), TypeField.Decimal, "Detalle_Monto"))
+            Consulta.Selected(New TCast(New TIsNull(Cal_Monto, New TValue(0)), TypeField.Float, "Detalle_Monto"))
             ' A missing calculation order falls back to 1 and a missing type to 'S'.
-            Consulta.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Orden"), New TValue(1)), TypeField.Int32, "Calculo_Orden"))
-            Consulta.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Tipo"), New TValue("S")), TypeField.String, "Calculo_Tipo"))
+            Consulta.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Orden"), New TValue(1)), TypeField.Int, "Calculo_Orden"))
+            Consulta.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Tipo"), New TValue("S")), TypeField.Varchar, "Calculo_Tipo"))
             ' The supplier default is pasted into the SQL text as 0 or 1. For type 'S', or a
             ' null type, a null flag takes that default. Every other type falls back to 1.
             Consulta.Selected(New TCast(New TField("", "case when isnull(C.Calculo_Tipo,'S') = 'S' then isnull(Calculo_Aplica_Impuesto," & vAplica_Impuesto & ") else isnull(Calculo_Aplica_Impuesto,1) end"), _
-                                        TypeField.Boolean, "Calculo_Aplica_Impuesto"))
-            Consulta.Selected(New TCast(New TValue(0), TypeField.Decimal, "Detalle_Costo_Bruto_Calculo"))
-            Consulta.Selected(New TCast(New TValue(0), TypeField.Decimal, "Detalle_Impuesto_Calculo"))
+                                        TypeField.Bit, "Calculo_Aplica_Impuesto"))
+            Consulta.Selected(New TCast(New TValue(0), TypeField.Float, "Detalle_Costo_Bruto_Calculo"))
+            Consulta.Selected(New TCast(New TValue(0), TypeField.Float, "Detalle_Impuesto_Calculo"))
 
             Consulta.From(New TFrom("Prov_Def_Descuentos", "A", True))
             Consulta.From(BJoin)
@@ -363,7 +363,7 @@ Public Class TProvDefDescuento : Inherits TManagerTable
                                       New TValue(0), "Detalle_Porcentaje")
 
             Dim Cal_Monto2 = New TExpOperation(New TValue(pMonto_Unidad / 100), _
-                                    OperacionExp.Producto, _
+                                    OperacionExp.Mult, _
                                     New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
 
             'Definicion del primer join en la consulta
@@ -377,21 +377,21 @@ Public Class TProvDefDescuento : Inherits TManagerTable
 
             Dim Consulta2 = New TQuery(_Transaccion.Conexion)
 
-            Consulta2.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int32, "Emp_Id"))
-            Consulta2.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int32, "Suc_Id"))
+            Consulta2.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int, "Emp_Id"))
+            Consulta2.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int, "Suc_Id"))
             Consulta2.Selected(New TValue(0, "Orden_Id"))
-            Consulta2.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int32, "Detalle_Id"))
+            Consulta2.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int, "Detalle_Id"))
             Consulta2.Selected(New TValue(pArticulo_Id, "Articulo_Id"))
             Consulta2.Selected(New TField("A", "DefDesc_Id", "Id"))
             Consulta2.Selected(New TField("A", "DefDesc_Nombre", "Nombre"))
             Consulta2.Selected(Cal_Porce2)
-            Consulta2.Selected(New TCast(New TIsNull(Cal_Monto2, New TValue(0)), TypeField.Decimal, "Detalle_Monto"))
-            Consulta2.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Orden"), New TValue(1)), TypeField.Int32, "Calculo_Orden"))
-            Consulta2.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Tipo"), New TValue("S")), TypeField.String, "Calculo_Tipo"))
+            Consulta2.Selected(New TCast(New TIsNull(Cal_Monto2, New TValue(0)), TypeField.Float, "Detalle_Monto"))
+            Consulta2.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Orden"), New TValue(1)), TypeField.Int, "Calculo_Orden"))
+            Consulta2.Selected(New TCast(New TIsNull(New TField("C", "Calculo_Tipo"), New TValue("S")), TypeField.Varchar, "Calculo_Tipo"))
             Consulta2.Selected(New TCast(New TField("", "case when isnull(C.Calculo_Tipo,'S') = 'S' then isnull(Calculo_Aplica_Impuesto," & vAplica_Impuesto & ") else isnull(Calculo_Aplica_Impuesto,1) end"), _
-                                        TypeField.Boolean, "Calculo_Aplica_Impuesto"))
-            Consulta2.Selected(New TCast(New TValue(0), TypeField.Decimal, "Detalle_Costo_Bruto_Calculo"))
-            Consulta2.Selected(New TCast(New TValue(0), TypeField.Decimal, "Detalle_Impuesto_Calculo"))
+                                        TypeField.Bit, "Calculo_Aplica_Impuesto"))
+            Consulta2.Selected(New TCast(New TValue(0), TypeField.Float, "Detalle_Costo_Bruto_Calculo"))
+            Consulta2.Selected(New TCast(New TValue(0), TypeField.Float, "Detalle_Impuesto_Calculo"))
 
             Consulta2.From(New TFrom("Prov_Def_Descuentos", "A", True))
             Consulta2.From(BJoin2)

@@ -268,7 +268,7 @@ Public Class TProveedor
 
             ' A left join, so suppliers whose chain has no matching Cadena row are still listed,
             ' with "Sin Definir" as the chain name. The join matches on company as well as chain.
-            Dim oJoin As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             oJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             oJoin.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
             Dim Consulta As New TQuery(Me._Transaccion.Conexion)
@@ -287,17 +287,17 @@ Public Class TProveedor
             If Param.TipoFiltro = TParam.Codigo Then
                 Consulta.Where(New TField("A", "Prov_ID"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
                 Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             ElseIf Param.TipoFiltro = TParam.Cadena_Nombre Then
                 Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 If Param.TipoElemento <> TTipoElemento.TODOS Then
                     Consulta.Where(New TField("A", "Prov_Extranjero"), OperadoresFiltros.Igual, New TConjunto(Param.TipoElemento))
                 End If
             ElseIf Param.TipoFiltro = TParam.Nombre_Estado Then
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Consulta.Where(New TField("A", "Prov_Extranjero"), OperadoresFiltros.Igual, New TConjunto(Param.TipoElemento))
             End If
             Consulta.OrdenBy("A", "Prov_Nombre")
@@ -332,7 +332,7 @@ Public Class TProveedor
     ''' </summary>
     Public Function Lista(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As List(Of TRegProveedor)
         Try
-            Dim oJoin As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             Dim Registros As New List(Of TRegProveedor)
 
             oJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -351,23 +351,23 @@ Public Class TProveedor
             If Param.TipoFiltro = TParam.Codigo Then
                 Consulta.Where(New TField("A", "Prov_ID"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
                 Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             ElseIf Param.TipoFiltro = TParam.Cadena_Nombre Then
                 Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 If Param.TipoElemento <> TTipoElemento.TODOS Then
                     Consulta.Where(New TField("A", "Prov_Extranjero"), OperadoresFiltros.Igual, New TConjunto(Param.TipoElemento))
                 End If
             ElseIf Param.TipoFiltro = TParam.Nombre_Estado Then
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Consulta.Where(New TField("A", "Prov_Extranjero"), OperadoresFiltros.Igual, New TConjunto(Param.TipoElemento))
             End If
             ' The purchase-type condition is added on top of whatever filter type was chosen.
             ' Param.Id_String holds the set of types for the IN. List has no such option.
             If Param.Filtrar_x_Tipo Then
-                Consulta.Where(New TField("A", "Prov_Tipo_Compra"), OperadoresFiltros.In, New TConjunto(Param.Id_String))
+                Consulta.Where(New TField("A", "Prov_Tipo_Compra"), OperadoresFiltros.En, New TConjunto(Param.Id_String))
             End If
             Consulta.OrdenBy("A", "Prov_Nombre")
 
@@ -466,7 +466,7 @@ Public Class TProveedor
     Public Function List_x_Cadenas(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As Boolean
         Try
 
-            Dim oJoin As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             oJoin.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             oJoin.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
             Dim Consulta As New TQuery(Me._Transaccion.Conexion)
@@ -481,7 +481,7 @@ Public Class TProveedor
             Consulta.From(oJoin)
             Consulta.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Param.Cadenas supplies the set of chain ids for the IN.
-            Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.In, New TConjunto(Param.Cadenas))
+            Consulta.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.En, New TConjunto(Param.Cadenas))
             ' Sorted by chain name first, so the suppliers of each chain come out together,
             ' ordered by name within the chain.
             Consulta.OrdenBy("B", "Cadena_Nombre")
@@ -522,10 +522,10 @@ Public Class TProveedor
             ' matched against the name only. The company comes from Col.Emp_Id, not from a
             ' parameter.
             If IsNumeric(pValor) Then
-                Consulta.WhereOR(New TField("A", "Prov_ID"), OperadoresFiltros.Similar, New TConjunto(pValor))
-                Consulta.WhereOR(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(pValor))
+                Consulta.WhereOR(New TField("A", "Prov_ID"), OperadoresFiltros.Parecido, New TConjunto(pValor))
+                Consulta.WhereOR(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor))
             Else
-                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Similar, New TConjunto(pValor))
+                Consulta.Where(New TField("A", "Prov_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pValor))
             End If
 
             Consulta.OrdenBy("A", "Prov_Nombre")

@@ -265,10 +265,10 @@ Public Class TProveedorAgenciaFtp : Inherits TManagerTable
             Dim sp As New TStoreProcedure(_Transaccion.Conexion)
             sp.SpName = "CU_Actualizar_Catalogo_Agencia_Proveedor"
 
-            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.Prov_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pAgencia_Origen_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pAgencia_Destino_Id), TTipoParamSP.Entrada)
+            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Prov_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(pAgencia_Origen_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(pAgencia_Destino_Id), TTipoParamSP.Input)
 
             If sp.Execute Then
                 Return True

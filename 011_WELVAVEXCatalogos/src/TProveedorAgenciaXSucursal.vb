@@ -142,11 +142,11 @@ Public Class TProveedorAgenciaXSucursal : Inherits TManagerTable
     Public Overrides Function List(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As Boolean
         Try
 
-            Dim J2 As New TJoin(TTipoJoin.InnerJoin, "Proveedor_Agencia", "B", True)
+            Dim J2 As New TJoin(TTipoJoin.Inner, "Proveedor_Agencia", "B", True)
             J2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             J2.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("P", "Prov_Id"))
 
-            Dim J3 As New TJoin(TTipoJoin.InnerJoin, "Proveedor_Agencia_x_Sucursal", "A", True)
+            Dim J3 As New TJoin(TTipoJoin.Inner, "Proveedor_Agencia_x_Sucursal", "A", True)
             J3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             J3.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TField("B", "Prov_Id"))
             J3.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TField("B", "Agencia_Id"))

@@ -220,12 +220,12 @@ Public Class TProveedorClasificacion
 
             Sel.Where(New TField("Emp_Id"), , New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sel.Where(New TField("A", "Clasificacion_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sel.Where(New TField("A", "Clasificacion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Sel.Where(New TField("A", "Clasificacion_Id"), , New TValue(Param.Id))
             End If
 
-            Sel.OrdenBy(New TField("A", "Clasificacion_Nombre"), TipoOrden.Asc)
+            Sel.OrdenBy(New TField("A", "Clasificacion_Nombre"), TipoOrden.Ascendente)
 
             If Sel.Open Then
                 ' An empty result still returns True. Callers must check Eof to see whether
@@ -267,12 +267,12 @@ Public Class TProveedorClasificacion
 
             Sel.Where(New TField("Emp_Id"), , New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sel.Where(New TField("A", "Clasificacion_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sel.Where(New TField("A", "Clasificacion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Sel.Where(New TField("A", "Clasificacion_Id"), , New TValue(Param.Id))
             End If
 
-            Sel.OrdenBy(New TField("A", "Clasificacion_Nombre"), TipoOrden.Asc)
+            Sel.OrdenBy(New TField("A", "Clasificacion_Nombre"), TipoOrden.Ascendente)
 
             If Sel.Open Then
                 ' Only Clasificacion_Id and Nombre are filled; the other properties keep their

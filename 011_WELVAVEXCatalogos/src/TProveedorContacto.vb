@@ -202,7 +202,7 @@ Public Class TProveedorContacto
             If Param.TipoFiltro = TParam.Codigo Then
                 Sql.Where(New TField("Contacto_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("Contacto_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("Contacto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' This returns True even when nothing matches. Callers must check _Eof to tell that
@@ -250,7 +250,7 @@ Public Class TProveedorContacto
             If Param.TipoFiltro = TParam.Codigo Then
                 Sql.Where(New TField("Contacto_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("Contacto_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("Contacto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Sql.Open Then

@@ -149,7 +149,7 @@ Public Class TProveedorDescuentoCalculo
             ' Nombre filter matches Prov_Id against the set in Param.Nombre. Id filter matches a
             ' single supplier. Any other TipoFiltro lists all suppliers of the company.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                cmd.Where(New TField("A", "Prov_Id"), OperadoresFiltros.IgualContenido, New TConjunto(Param.Nombre))
+                cmd.Where(New TField("A", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 cmd.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -184,7 +184,7 @@ Public Class TProveedorDescuentoCalculo
             ' Left join with the supplier test inside the join condition, so every discount
             ' defined for the company appears even when this supplier has no stored setting.
             ' Moving the supplier test to the Where would drop those discounts.
-            Dim From_Calculo_Proveedor_Descuento As New TJoin(TTipoJoin.TLeftJoin, "Proveedor_Descuento_Calculo", "B", True)
+            Dim From_Calculo_Proveedor_Descuento As New TJoin(TTipoJoin.Left, "Proveedor_Descuento_Calculo", "B", True)
             From_Calculo_Proveedor_Descuento.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             From_Calculo_Proveedor_Descuento.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros.Igual, New TField("A", "DefDesc_Id"))
             From_Calculo_Proveedor_Descuento.Where(New TField("B", "Prov_ID"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))

@@ -236,7 +236,7 @@ Inherits TManagerTable
             If Param.TipoFiltro = TParam.FiltroCodigo Then
                 Qry.Where(New TField("A", "Formato_Archivo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.FiltroNombre Then
-                Qry.Where(New TField("A", "Formato_Archivo_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                Qry.Where(New TField("A", "Formato_Archivo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Qry.Open Then

@@ -64,8 +64,8 @@ Public Class TRuta
          upd.SetValue("Ruta_Nombre", New TValue(Me._Cols.Nombre))
          upd.SetValue("Ruta_Estado", New TValue(Me._Cols.Estado))
          upd.SetValue("Ruta_Fec_Actualizacion", New TValue(Now))
-         upd.Where(New TField("Emp_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Emp_id))
-         upd.Where(New TField("Ruta_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Ruta_id))
+         upd.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+         upd.Where(New TField("Ruta_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Ruta_id))
          If upd.Execute() Then
             Return True
          Else
@@ -86,8 +86,8 @@ Public Class TRuta
       Try
          Dim del As New TDelete(Me._Transaccion.Conexion)
          del.Table = "INV_Ruta"
-         del.Where(New TField("Emp_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Emp_id))
-         del.Where(New TField("Ruta_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Ruta_id))
+         del.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+         del.Where(New TField("Ruta_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Ruta_id))
          If del.Execute() Then
             Return True
          Else
@@ -109,8 +109,8 @@ Public Class TRuta
          co.Selected(New TField("A", "Ruta_Nombre"))
          co.Selected(New TField("A", "Ruta_Estado"))
          co.From(New TFrom("INV_Ruta", "A", True))
-         co.Where(New TField("A", "Emp_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Emp_id))
-         co.Where(New TField("A", "Ruta_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Ruta_id))
+         co.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+         co.Where(New TField("A", "Ruta_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Ruta_id))
 
          If co.Open Then
 
@@ -153,15 +153,15 @@ Public Class TRuta
 
 
          co.From(New TFrom("INV_Ruta", "A", True))
-         co.Where(New TField("A", "Emp_id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
+         co.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
          ' Any other TipoFiltro value leaves only the company filter, listing every route of that
          ' company.
          If Param.TipoFiltro = TParam.Id Then
-            co.Where(New TField("A", "Ruta_id"), OperadoresFiltros._igual, New TValue(Param.Id))
+            co.Where(New TField("A", "Ruta_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
          ElseIf Param.TipoFiltro = TParam.Nombre Then
-            co.Where(New TField("A", "Ruta_Nombre"), OperadoresFiltros._like, New TConjunto(Param.Nombre))
+            co.Where(New TField("A", "Ruta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
          ElseIf Param.TipoFiltro = TParam.Estado Then
-            co.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros._igual, New TValue(Param.Estado))
+            co.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros.Igual, New TValue(Param.Estado))
          End If
 
          If co.Open Then
@@ -195,13 +195,13 @@ Public Class TRuta
 
 
          co.From(New TFrom("INV_Ruta", "A", True))
-         co.Where(New TField("A", "Emp_id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
+         co.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
          If Param.TipoFiltro = TParam.Id Then
-            co.Where(New TField("A", "Ruta_id"), OperadoresFiltros._igual, New TValue(Param.Id))
+            co.Where(New TField("A", "Ruta_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
          ElseIf Param.TipoFiltro = TParam.Nombre Then
-            co.Where(New TField("A", "Ruta_Nombre"), OperadoresFiltros._like, New TConjunto(Param.Nombre))
+            co.Where(New TField("A", "Ruta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
          ElseIf Param.TipoFiltro = TParam.Estado Then
-            co.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros._igual, New TValue(Param.Estado))
+            co.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros.Igual, New TValue(Param.Estado))
          End If
 
          If co.Open Then
@@ -251,7 +251,7 @@ Public Class TRuta
       Dim cons As New TQuery(Me._Transaccion.Conexion)
       cons.Selected(New TMax(New TField("A", "Ruta_id"), "Maximo"))
       cons.From(New TFrom("INV_Ruta", "A", True))
-      cons.Where(New TField("A", "Emp_id"), OperadoresFiltros._igual, New TValue(Me._Cols.Emp_id))
+      cons.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
       If cons.Open Then
          ' MAX over no rows yields NULL, so a company's first route gets number 1.
          If IsDBNull(cons.Data.Rows(0).Item("Maximo")) Then

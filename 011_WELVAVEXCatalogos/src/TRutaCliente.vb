@@ -639,7 +639,7 @@ Public Class TRutaCliente
             sSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             sSql.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
-            sSql.OrdenBy(New TField("A", "Ruta_Orden"), TipoOrden.Asendente)
+            sSql.OrdenBy(New TField("A", "Ruta_Orden"), TipoOrden.Ascendente)
 
             If sSql.Open Then
                 Clear()
@@ -679,7 +679,7 @@ Public Class TRutaCliente
             sSql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             sSql.Where(New TField("B", "Cliente_id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
             sSql.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros.Igual, New TValue(1))
-            sSql.OrdenBy("B", "Ruta_Orden", TipoOrden.Asendente)
+            sSql.OrdenBy("B", "Ruta_Orden", TipoOrden.Ascendente)
 
             If sSql.Open Then
                 _Eof = sSql.RowCount <= 0

@@ -47,11 +47,11 @@ Public Class TSegEmpresaXUsuarioDash
             Dim _SegEmpresaXUsuario As New List(Of TRegSegEmpresaXUsuarioDash)
             Dim _SegEmpresaXUsuario_Cmd As New TQuery(_Transaccion.Conexion)
             '*************
-            Dim _Join As New TJoin(TTipoJoin.Inner_Join, "seg_menu_X_usuario", "B", True)
+            Dim _Join As New TJoin(TTipoJoin.Inner, "seg_menu_X_usuario", "B", True)
             ' The inner join yields one row per matching menu entry of the user, so Distinct
             ' collapses repeats to one row per company, user and date.
-            _Join.Where(New TField("A", "usuario_id"), OperadoresFiltros.IgualA, New TField("B", "usuario_id"))
-            _Join.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.IgualA, New TValue(38))
+            _Join.Where(New TField("A", "usuario_id"), OperadoresFiltros.Igual, New TField("B", "usuario_id"))
+            _Join.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
             '*************
             _SegEmpresaXUsuario_Cmd.Distinct = True
             ' The aliases EmpId, UsuarioId and Fecha must match the column names read when

@@ -52,9 +52,9 @@ Public Class TSegSucursalXRolDash
             Dim listRegistros As New List(Of TRegSegSucursalXRolDash)
             Dim oSel As New TQuery(_Transaccion.Conexion)
 
-            Dim oJoin As New TJoin(TTipoJoin.innerJoin, "seg_menu_X_rol", "B", True)
-            oJoin.Where(New TField("A", "rol_id"), OperadoresFiltros.opIgual, New TField("B", "rol_id"))
-            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.opIgual, New TValue(38))
+            Dim oJoin As New TJoin(TTipoJoin.Inner, "seg_menu_X_rol", "B", True)
+            oJoin.Where(New TField("A", "rol_id"), OperadoresFiltros.Igual, New TField("B", "rol_id"))
+            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
 
             ' A role with three menu entries in module 38 joins to three identical rows per
             ' branch. Distinct folds them into one.

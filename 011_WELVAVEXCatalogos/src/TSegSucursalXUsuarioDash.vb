@@ -50,9 +50,9 @@ Public Class TSegSucursalXUsuarioDash
 
             ' The join is on the user's own menu, not the role menu. A user who reaches module 38
             ' only through a role is left out.
-            Dim oJoin As New TJoin(TTipoJoin.innerJoin, "seg_menu_X_usuario", "B", True)
-            oJoin.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.opIgual, New TField("B", "Usuario_Id"))
-            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.opIgual, New TValue(38))
+            Dim oJoin As New TJoin(TTipoJoin.Inner, "seg_menu_X_usuario", "B", True)
+            oJoin.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
+            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
 
             ' Several menu entries in module 38 for one user would repeat each branch row.
             ' Distinct keeps one.

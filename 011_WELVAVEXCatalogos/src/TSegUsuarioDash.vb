@@ -57,9 +57,9 @@ Public Class TSegUsuarioDash
 
             ' Access comes from the role menu only. Entries in a user's own menu are not
             ' considered here.
-            Dim oJoin As New TJoin(TTipoJoin.innerJoin, "seg_menu_X_rol", "B", True)
-            oJoin.Where(New TField("A", "Rol_Id"), OperadoresFiltros.opIgual, New TField("B", "Rol_Id"))
-            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.opIgual, New TValue(38))
+            Dim oJoin As New TJoin(TTipoJoin.Inner, "seg_menu_X_rol", "B", True)
+            oJoin.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
+            oJoin.Where(New TField("B", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(38))
 
 
             ' Every selected column comes from Seg_Usuario, so the rows repeated by the join are

@@ -268,7 +268,7 @@ Public Class TServicio
 
                 ElseIf Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
 
-                    .Where(New AccesoDatos.TField("A", "Servicio_Nombre"), AccesoDatos.OperadoresFiltros.Contenido, New AccesoDatos.TConjunto(Param.Nombre))
+                    .Where(New AccesoDatos.TField("A", "Servicio_Nombre"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(Param.Nombre))
 
                 End If
 
@@ -324,7 +324,7 @@ Public Class TServicio
             ' Sum of the linked tax ids, with 0 for a service the left join finds no link for. It
             ' is read only as a flag: taxes 2 and 5 give 7, and a service with no link gives 0.
             LvSum = New AccesoDatos.TSum(New AccesoDatos.TIsNull(New AccesoDatos.TField("B", "Impuesto_Id"), New AccesoDatos.TValue(0)), "Impuesto_Id")
-            LvJoin = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "PV_Servicio_Impuesto", "B", True)
+            LvJoin = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "PV_Servicio_Impuesto", "B", True)
 
 
             LvJoin.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
@@ -536,25 +536,25 @@ Public Class TServicio
             Lvnot_exists.NotExits = True
             Lvnot_exists2.NotExits = True
 
-            Dim LvJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "PV_Servicio_Impuesto", "B", True)
+            Dim LvJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "PV_Servicio_Impuesto", "B", True)
             LvJoin.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
             LvJoin.Where(New AccesoDatos.TField("B", "Servicio_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Servicio_Id"))
 
-            Dim LvJoin2 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Impuesto_Sucursal", "C", True)
+            Dim LvJoin2 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Impuesto_Sucursal", "C", True)
             LvJoin2.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
             LvJoin2.Where(New AccesoDatos.TField("B", "Impuesto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Impuesto_Id"))
             ' The branch filter sits in the join, not in the WHERE, so a linked tax with no row
             ' for this branch still yields a row with a null percentage instead of dropping it.
             LvJoin2.Where(New AccesoDatos.TField("C", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Sucursal))
 
-            Dim LvJoin3 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Impuesto_Exento_Cliente", "E", True)
+            Dim LvJoin3 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Impuesto_Exento_Cliente", "E", True)
             LvJoin3.Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
             LvJoin3.Where(New AccesoDatos.TField("C", "Impuesto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Impuesto_Id"))
             ' The customer filter is in the join for the same reason: non-exempt taxes stay as
             ' rows with null E columns.
             LvJoin3.Where(New AccesoDatos.TField("E", "Cliente_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Cliente))
 
-            Dim LvJoin4 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Impuesto_Exento_Tipo_Cliente", "F", True)
+            Dim LvJoin4 As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Impuesto_Exento_Tipo_Cliente", "F", True)
             LvJoin4.Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
             LvJoin4.Where(New AccesoDatos.TField("F", "Impuesto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Impuesto_Id"))
 
@@ -640,7 +640,7 @@ Public Class TServicio
 
             LvCase.AddWhen(New AccesoDatos.TValue(0), New AccesoDatos.TValue(0))
 
-            Dim LvJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "PV_Servicio_Impuesto", "B", True)
+            Dim LvJoin As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "PV_Servicio_Impuesto", "B", True)
 
             ' The service filter is in the join so that every tax of the company is listed, linked
             ' or not.

@@ -296,7 +296,7 @@ Public Class TServicioExterno
 				If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Codigo Then
 					.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 				ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-					.Where(New TField("A", "Servicio_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+					.Where(New TField("A", "Servicio_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 				End If
 
 				If .Open Then
@@ -474,7 +474,7 @@ Public Class TServicioExterno
 					' Articulo_Id is text, so the numeric Param.Id is compared through ToString.
 					.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id.ToString))
 				ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-					.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+					.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 				End If
 
 				If .Open Then
@@ -529,7 +529,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Autorizador))
 				.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(Param.Servicio))
 				' Log entries in state "ER" are not counted as uses.
-				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Distinto_Que, New TValue("ER"))
+				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Diferente, New TValue("ER"))
 
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 				' Tickets and invoices are counted only when their detail row has TipoDoc_Id 1.
@@ -550,7 +550,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Autorizador))
 				.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(Param.Servicio))
-				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Distinto_Que, New TValue("ER"))
+				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Diferente, New TValue("ER"))
 
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 				.Where(New TField("B", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(1))
@@ -570,7 +570,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(Param.Autorizador))
 				.Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TValue(Param.Servicio))
-				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Distinto_Que, New TValue("ER"))
+				.Where(New TField("A", "Bitacora_Estado"), OperadoresFiltros.Diferente, New TValue("ER"))
 
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 				.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -694,7 +694,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("B", "Autorizador_Id"))
 				.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 				' A branch row counts only when its internal code is not empty.
-				.Where(New TField("B", "AxS_CodigoInterno"), OperadoresFiltros.Distinto_Que, New TValue(""))
+				.Where(New TField("B", "AxS_CodigoInterno"), OperadoresFiltros.Diferente, New TValue(""))
 
 				.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 				.Where(New TField("B", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("C", "Autorizador_Id"))
@@ -723,7 +723,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("B", "Autorizador_Id"))
 				.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-				.Where(New TField("B", "AxS_CodigoInterno"), OperadoresFiltros.Distinto_Que, New TValue(""))
+				.Where(New TField("B", "AxS_CodigoInterno"), OperadoresFiltros.Diferente, New TValue(""))
 
 				.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 				.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
@@ -809,7 +809,7 @@ Public Class TServicioExterno
 	''' </summary>
 	Public Function List_Servicio_Empresa(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As Boolean
 		Try
-			Dim xJoin As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Outer_Left, "Servicio_Externo_Llave_Consulta", "B", True)
+			Dim xJoin As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Servicio_Externo_Llave_Consulta", "B", True)
 			Dim SentenciaSQL As WELVAVEX.AccesoDatos.TQuery
 
 			SentenciaSQL = New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -971,7 +971,7 @@ Public Class TServicioExterno
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 				' Autorizador_Id is compared against the text "2", so rows of that authorizer are
 				' left out.
-				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Distinto_Que, New TValue("2"))
+				.Where(New TField("A", "Autorizador_Id"), OperadoresFiltros.Diferente, New TValue("2"))
 				.Where(New TField("A", "Servicio_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Servicio_Tipo))
 				.Where(New TField("A", "Servicio_Tipo_Monto_Permitido"), OperadoresFiltros.Igual, New TValue(1))
 				.Where(New TField("A", "Servicio_Pago_App"), OperadoresFiltros.Igual, New TValue(1))

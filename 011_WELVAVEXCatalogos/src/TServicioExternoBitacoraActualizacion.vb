@@ -61,7 +61,7 @@ Public Overrides Function Modify() As Boolean
 			' Only the row with the current Bitacora_Id is changed. Every other column but
 			' Proceso_Fec_Insercion, which keeps the time the row was inserted, is replaced by
 			' the values in Col.
-			.Where(New WELVAVEX.AccesoDatos.TField("Bitacora_Id"),WELVAVEX.AccesoDatos.OperadoresFiltros._Igual_,New WELVAVEX.AccesoDatos.TValue(_Cols.Bitacora_Id))
+			.Where(New WELVAVEX.AccesoDatos.TField("Bitacora_Id"),WELVAVEX.AccesoDatos.OperadoresFiltros.Igual,New WELVAVEX.AccesoDatos.TValue(_Cols.Bitacora_Id))
 			If .Execute() Then
 				Return True
 			Else
@@ -80,7 +80,7 @@ Public Overrides Function Remove() As Boolean
            Dim TSQL As New TDelete(Me._Transaccion.Conexion)
            With TSQL
             	.Table = "Servicio_Externo_Bitacora_Actualizacion" 
-			.Where(New TField("Bitacora_Id"),OperadoresFiltros._Igual_,New TValue(_Cols.Bitacora_Id))
+			.Where(New TField("Bitacora_Id"),OperadoresFiltros.Igual,New TValue(_Cols.Bitacora_Id))
 			If .Execute() Then
 				Return True
                Else
@@ -107,7 +107,7 @@ Public Overrides Function ListKey() As Boolean
 				.Selected(New TField("A", "Proceso_Mensaje"))
 				.Selected(New TField("A", "Proceso_Fec_Insercion"))
 				.From(New TFrom("Servicio_Externo_Bitacora_Actualizacion", "A", True))
-			.Where(New TField("Bitacora_Id"), OperadoresFiltros._Igual_, New TValue(_Cols.Bitacora_Id))
+			.Where(New TField("Bitacora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bitacora_Id))
 			If .Open Then 
 				If .RowCount > 0 Then
 					_Eof = False
@@ -148,7 +148,7 @@ Public Overrides Function ListKey() As Boolean
 				.Selected(New TField("A", "Proceso_Mensaje"))
 				.Selected(New TField("A", "Proceso_Fec_Insercion"))
 				.From(New TFrom("Servicio_Externo_Bitacora_Actualizacion", "A", True))
-			.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual_, New TValue(Param.Empresa))
+			.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 			If .Open Then
 				_Eof = (.RowCount <= 0)
 				MyBase.Clear()

@@ -325,8 +325,8 @@ Public Class TServicioExternoComision
                 ' First branch: an existing row whose span holds ValorMinimo, with the upper
                 ' end exclusive. Existing 100–500 with a new minimum of 400 matches, because 100
                 ' <= 400 and 500 > 400.
-                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.ValorMinimo))
-                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor_que, New TValue(Param.ValorMinimo))
+                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.MenorOIgual, New TValue(Param.ValorMinimo))
+                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor, New TValue(Param.ValorMinimo))
 
 
             End With
@@ -343,8 +343,8 @@ Public Class TServicioExternoComision
                 ' end exclusive. Existing 100–500 with a new maximum of 200 matches. A new
                 ' maximum equal to an existing minimum of 100 does not, because bands start
                 ' above their minimum.
-                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor_que, New TValue(Param.ValorMaximo))
-                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor_que, New TValue(Param.ValorMaximo))
+                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Menor, New TValue(Param.ValorMaximo))
+                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Mayor, New TValue(Param.ValorMaximo))
 
 
             End With
@@ -358,8 +358,8 @@ Public Class TServicioExternoComision
                 .Where(New TField("Servicio_Id"), , New TValue(Param.Servicio))
                 .Where(New TField("Autorizador_Id"), , New TValue(Param.Autorizador))
                 ' Third branch: an existing row lying wholly inside the new range.
-                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.ValorMinimo))
-                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.ValorMaximo))
+                .Where(New TField("A", "Comision_Monto_Minimo"), OperadoresFiltros.MayorOIgual, New TValue(Param.ValorMinimo))
+                .Where(New TField("A", "Comision_Monto_Maximo"), OperadoresFiltros.MenorOIgual, New TValue(Param.ValorMaximo))
             End With
 
             Sql_Union.AddSql(qrya)

@@ -149,7 +149,7 @@ Public Class TSincroniza_Tablas
             ' name filter.
             Instruccion.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Diferente, New TValue("Bit_Tabla_Borrar"))
             If Param.TipoFiltro = TParam.NombreFiltro Then
-                Instruccion.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Comodin, New TConjunto(Param.Nombre))
+                Instruccion.Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Instruccion.OrdenBy("A", "Tabla_Orden", TipoOrden.Ascendente)
             If Instruccion.Open Then
@@ -261,7 +261,7 @@ Public Class TSincroniza_Tablas
             ' With "Todas" every table of the register is reset. Any other value is passed as the
             ' set for the Dentro filter on Tabla_Nombre.
             If pParam.Id_String <> "Todas" Then
-                Instruccion.Where(New TField("Tabla_Nombre"), OperadoresFiltros.Dentro, New TConjunto(pParam.Id_String))
+                Instruccion.Where(New TField("Tabla_Nombre"), OperadoresFiltros.En, New TConjunto(pParam.Id_String))
             End If
             If Instruccion.Execute Then
                 Return True

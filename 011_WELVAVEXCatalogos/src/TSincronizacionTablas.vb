@@ -88,7 +88,7 @@ Public Class TSincronizacionTablas
 
     Private Function Sincronizar_ServerToLocal_Tablas(pTabla_Nombre As String, pFecha As DateTime) As Boolean
         Try
-            Dim DataTablas As DataTable = Sincronizar_Tablas_ConsultarTablas(pTabla_Nombre, TipoOrden.ASC)
+            Dim DataTablas As DataTable = Sincronizar_Tablas_ConsultarTablas(pTabla_Nombre, TipoOrden.Ascendente)
             If Not IsNothing(DataTablas) AndAlso DataTablas.Rows.Count > 0 Then
                 _Data = Nothing
                 For Each row As DataRow In DataTablas.Rows
@@ -315,7 +315,7 @@ Public Class TSincronizacionTablas
                 ' highest value in each batch is the point to resume from.
                 Query.Where(New TField("A", Lista_NombreConsecutivo(0)), OperadoresFiltros.Mayor, New TValue(_Consecutivo))
                 Query.Top = pMaximo
-                Query.OrdenBy("A", Lista_NombreConsecutivo(0), TipoOrden.ASC)
+                Query.OrdenBy("A", Lista_NombreConsecutivo(0), TipoOrden.Ascendente)
             Else
                 Query.Top = 0
             End If
@@ -638,7 +638,7 @@ Public Class TSincronizacionTablas
 
                 ' Tables are visited in the reverse of copy order. When Tabla_Orden puts parent
                 ' tables first, dependent rows are deleted first.
-                Dim DataTablas As DataTable = Sincronizar_Tablas_ConsultarTablas(String.Empty, TipoOrden.DESC)
+                Dim DataTablas As DataTable = Sincronizar_Tablas_ConsultarTablas(String.Empty, TipoOrden.Descendente)
                 If Not IsNothing(DataTablas) AndAlso DataTablas.Rows.Count > 0 Then
                     _Data = Nothing
                     For Each row As DataRow In DataTablas.Rows
@@ -664,7 +664,7 @@ Public Class TSincronizacionTablas
                 'Filtrar consecutivos si existe algún código
                 If Not String.IsNullOrEmpty(Tabla_Nombre_Consecutivo) Then
                     ' Only rows whose consecutive appears in the comma list are deleted.
-                    .Where(New TField(Tabla_Nombre_Consecutivo), OperadoresFiltros.Contenido, New TConjunto(Consecutivos))
+                    .Where(New TField(Tabla_Nombre_Consecutivo), OperadoresFiltros.En, New TConjunto(Consecutivos))
                 End If
 
                 If .Execute Then

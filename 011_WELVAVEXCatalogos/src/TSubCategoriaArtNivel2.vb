@@ -190,10 +190,10 @@ Public Class TSubCategoriaArtNivel2
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "SubCategoria2_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "SubCategoria2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
-                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.Ascendente)
 
                 If .Open Then
                     Me._Eof = (.RowCount <= 0)
@@ -232,9 +232,9 @@ Public Class TSubCategoriaArtNivel2
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "SubCategoria2_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "SubCategoria2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
-                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.Ascendente)
 
                 If .Open Then
                     Return (From A In .Data.Rows Select New TRegSubCategoriaArtNivel2 With {.SubCategoria2_Id = CInt(A("Id")), .Nombre = CStr(A("Nombre"))}).ToList
@@ -263,7 +263,7 @@ Public Class TSubCategoriaArtNivel2
                 .From(New TFrom("SubCategoria2_Articulo", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
-                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.ASC)
+                .OrdenBy(New TField("A", "SubCategoria2_Nombre"), TipoOrden.Ascendente)
                 If .Open Then
                     Return (From A In .Data.Rows Select New TRegSubCategoriaArtNivel2 With {.SubCategoria2_Id = CInt(A("Id")), .Nombre = CStr(A("Nombre")), .Categoria_Id = CInt(A("Categoria")), .SubCategoria_Id = CInt(A("SubCategoria"))}).ToList
                 Else

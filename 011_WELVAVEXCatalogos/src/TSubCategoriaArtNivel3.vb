@@ -226,7 +226,7 @@ Public Class TSubCategoriaArtNivel3
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New AccesoDatos.TField("A", "SubCategoria3_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.OperadoresFiltros.Like, New AccesoDatos.TConjunto(Param.Nombre))
+                    .Where(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.TipoOrden.Ascendente)
@@ -282,7 +282,7 @@ Public Class TSubCategoriaArtNivel3
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New AccesoDatos.TField("A", "SubCategoria3_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.OperadoresFiltros.Like, New AccesoDatos.TConjunto(Param.Nombre))
+                    .Where(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New AccesoDatos.TField("A", "SubCategoria3_Nombre"), AccesoDatos.TipoOrden.Ascendente)

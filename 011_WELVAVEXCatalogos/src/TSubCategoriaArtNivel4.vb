@@ -202,7 +202,7 @@ Public Class TSubCategoriaArtNivel4
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "SubCategoria4_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "SubCategoria4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New TField("A", "SubCategoria4_Nombre"), TipoOrden.Ascendente)
@@ -250,7 +250,7 @@ Public Class TSubCategoriaArtNivel4
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "SubCategoria4_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "SubCategoria4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New TField("A", "SubCategoria4_Nombre"), TipoOrden.Ascendente)
@@ -319,7 +319,7 @@ Public Class TSubCategoriaArtNivel4
             Dim inst_query As New TQuery(_Transaccion.Conexion)
             ' Each join's condition only refers to aliases already in the query (D to E, C to D, B
             ' to C, A to B), so the From calls below must keep this order.
-            Dim join5 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria3_Articulo", "D", True)
+            Dim join5 As New TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "D", True)
             With join5
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 .Where(New TField("E", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))
@@ -327,20 +327,20 @@ Public Class TSubCategoriaArtNivel4
                 .Where(New TField("E", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D", "SubCategoria2_Id"))
                 .Where(New TField("E", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D", "SubCategoria3_Id"))
             End With
-            Dim join4 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria2_Articulo", "C", True)
+            Dim join4 As New TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "C", True)
             With join4
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))
                 .Where(New TField("C", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D", "SubCategoria_Id"))
                 .Where(New TField("C", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D", "SubCategoria2_Id"))
             End With
-            Dim join3 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria_Articulo", "B", True)
+            Dim join3 As New TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "B", True)
             With join3
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
                 .Where(New TField("B", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C", "SubCategoria_Id"))
             End With
-            Dim join2 As New TJoin(TTipoJoin.InnerJoin, "Categoria_Articulo", "A", True)
+            Dim join2 As New TJoin(TTipoJoin.Inner, "Categoria_Articulo", "A", True)
             With join2
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Categoria_Id"), OperadoresFiltros.Igual, New TField("A", "Categoria_Id"))

@@ -173,7 +173,7 @@ Public Class TSubCategoriaProv
             If Param.TipoFiltro = TParam.Codigo Then
                 sql.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "SubCategoria_Nombre"), OperadoresFiltros.Semejante2, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "SubCategoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             sql.OrdenBy(New TField("A", "SubCategoria_Nombre"), TipoOrden.Ascendente)
@@ -218,7 +218,7 @@ Public Class TSubCategoriaProv
             If Param.TipoFiltro = TParam.Codigo Then
                 sql.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "SubCategoria_Nombre"), OperadoresFiltros.Semejante2, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "SubCategoria_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             sql.OrdenBy(New TField("A", "SubCategoria_Nombre"), TipoOrden.Ascendente)

@@ -231,7 +231,7 @@ Public Class TSubDocumento
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
-                If Param.TipoFiltro = TParam.Nombre Then Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                If Param.TipoFiltro = TParam.Nombre Then Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             '--------------------------------------
             If Query.Open Then
@@ -303,7 +303,7 @@ Public Class TSubDocumento
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Query.Open Then
                 _Eof = Not (Query.RowCount > 0)
@@ -359,7 +359,7 @@ Public Class TSubDocumento
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then
@@ -409,7 +409,7 @@ Public Class TSubDocumento
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Similar, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "SubDoc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Query.Open Then
                 ' There is no Clear() here. The result is added after whatever tables _Data
@@ -485,7 +485,7 @@ Public Class TSubDocumento
 
     Public Function ConsultaParaReporte(pEmpresa As Integer) As Boolean
         Try
-            Dim Join As New TJoin(TTipoJoin.InnerJoin, "Parametro_Generales", "B", True)
+            Dim Join As New TJoin(TTipoJoin.Inner, "Parametro_Generales", "B", True)
             ' SUBSTRING(...,13,1) takes the single character after the 12-letter prefix
             ' "Factura_Tipo"; for example, "Factura_Tipo3" joins to Doc_Id 3. Only one character
             ' is compared, so only Doc_Id values 0 through 9 can match.
@@ -503,7 +503,7 @@ Public Class TSubDocumento
             Query.From(Join)
             '--------------------------------------
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
-            Query.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Similar, New TField("Factura_Tipo"))
+            Query.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Parecido, New TField("Factura_Tipo"))
             '--------------------------------------
             If Query.Open Then
                 _Eof = Not (Query.RowCount > 0)

@@ -52,7 +52,7 @@ Public Class TSubDocumentoTipoConsecutivo
             ' cash-register type is returned.
             Select Case Param.TipoFiltro
                 Case TParam.NombreSubDocumentoTipoCosecutivo
-                    oQuery.Where(New TField("A", "SubDoc_Tipo_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    oQuery.Where(New TField("A", "SubDoc_Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Case Else
 
             End Select
@@ -139,7 +139,7 @@ Public Class TSubDocumentoTipoConsecutivo
 
             Select Case Param.TipoFiltro
                 Case TParam.NombreSubDocumentoTipoCosecutivo
-                    oQuery.Where(New TField("A", "SubDoc_Tipo_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    oQuery.Where(New TField("A", "SubDoc_Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Case Else
 
             End Select

@@ -35,23 +35,23 @@ Partial Public Class TSucursal
                 ' Param.Id. A user with no rows there gets an empty result, not an error.
                 .From(New TFrom("Seg_Sucursal_x_Usuario", "D", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-                .Where(New TField("D", "Usuario_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 ' The > 0 filters drop rows whose id is 0, for both chains and branches.
-                .Where(New TField("B", "Cadena_Id"), OperadoresFiltros.opMayor, New TValue(0))
-                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-                .Where(New TField("C", "Suc_Id"), OperadoresFiltros.opMayor, New TValue(0))
-                .Where(New TField("C", "Cadena_Id"), OperadoresFiltros.opIgual, New TField("B", "Cadena_Id"))
+                .Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
 
                 'Filtros de usuario
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.opIgual, New TField("C", "Suc_Id"))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
-                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("B", "Cadena_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("C", "Suc_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("B", "Cadena_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("C", "Suc_Nombre"), TipoOrden.Ascendente)
 
                 If .Open() Then
 
@@ -110,41 +110,41 @@ Partial Public Class TSucursal
                 .From(New TFrom("Sucursal", "E", True))
                 .From(New TFrom("Seg_Sucursal_x_Usuario", "F", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-                .Where(New TField("F", "Usuario_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
                 ' Level keys are composite. Each level joins on Emp_Id and every parent level id,
                 ' so a Nivel2_Id reused under a different Nivel1 is not mixed in.
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.opMayor, New TValue(0))
-                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-                .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("B", "Nivel1_Id"))
-                .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.opMayor, New TValue(0))
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-                .Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel1_Id"))
-                .Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel2_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+                .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+                .Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
                 ' The > 0 filters drop every level whose id is 0. A branch whose Nivel1, Nivel2 or
                 ' Nivel3 is 0 never appears here, though it may appear in
                 ' ObtenerSucursalesXCadena.
-                .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.opMayor, New TValue(0))
+                .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-                .Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-                .Where(New TField("E", "Suc_Id"), OperadoresFiltros.opMayor, New TValue(0))
-                .Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel1_Id"))
-                .Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel2_Id"))
-                .Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel3_Id"))
+                .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                .Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+                .Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+                .Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
                 'Filtros de usuario
-                .Where(New TField("F", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E", "Emp_Id"))
-                .Where(New TField("F", "Suc_Id"), OperadoresFiltros.opIgual, New TField("E", "Suc_Id"))
+                .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
 
                 ' Rows are sorted by name at each level, company down to branch, so a tree can be
                 ' built in one pass.
-                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascending)
-                .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
                 If .Open() Then
 
@@ -184,12 +184,12 @@ Partial Public Class TSucursal
                 .From(New TFrom("Sucursal_x_Cedi", "A", True))
                 .From(New TFrom("Sucursal", "B", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 ' A CEDI is itself a branch, so its name comes from Sucursal matched on Cedi_Id.
-                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.opIgual, New TField("A", "Cedi_Id"))
+                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
 
                 ' Unlike the listing methods, this does not reset _Cols. The table replaces
                 ' whatever _Data already holds.
@@ -269,11 +269,11 @@ Partial Public Class TSucursal
 
                 .From(New TFrom("Sucursal", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' The current branch is excluded by id within the same company.
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opDiferente, New TValue(_Cols.Suc_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Suc_Id))
 
-                .OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
                 If .Open Then
 
@@ -319,14 +319,14 @@ Partial Public Class TSucursal
                 .From(New TFrom("Proveedor", "P", True))
 
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' The current branch's Suc_Id is used as the CEDI whose chain and supplier links
                 ' are listed.
-                .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                .Where(New TField("C", "Cadena_Id"), OperadoresFiltros.opIgual, New TField("A", "Cadena_Id"))
-                .Where(New TField("P", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                .Where(New TField("P", "Prov_Id"), OperadoresFiltros.opIgual, New TField("A", "Prov_Id"))
+                .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("C", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
+                .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("P", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
 
                 If .Open Then

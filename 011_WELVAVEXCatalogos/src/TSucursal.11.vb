@@ -27,14 +27,14 @@ Partial Public Class TSucursal
             Q.From(New TFrom("Sucursal", "S", True))
             Q.From(New TFrom("Cliente", "C", True))
 
-            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Emp_Id))
-            Q.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Suc_Id))
+            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
-            Q.Where(New TField("S", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("A", "Emp_Id"))
-            Q.Where(New TField("S", "Suc_Id"), OperadoresFiltros.fiIgual, New TField("A", "Suc_Id"))
+            Q.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Q.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
-            Q.Where(New TField("C", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("A", "Emp_Id"))
-            Q.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.fiIgual, New TField("A", "Cliente_Id"))
+            Q.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Q.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
             If (Q.Open) Then
                 ' _Eof is taken from this query's row count before the previous data is cleared
@@ -143,9 +143,9 @@ Partial Public Class TSucursal
 
             Q.From(New TFrom("Sucursal_x_Cedi", "A", True))
 
-            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TValue(Param.Empresa))
-            Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.fiIgual, New TValue(Param.Sucursal))
-            Q.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.fiIgual, New TValue(Param.CEDI))
+            Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
 
             If Q.Open() Then
                 If Q.RowCount > 0 Then
@@ -182,8 +182,8 @@ Partial Public Class TSucursal
 
             Q.From(New TFrom("Sucursal", True))
 
-            Q.Where(New TField("Emp_Id"), OperadoresFiltros.fiIgual, New TValue(pEmp_Id))
-            Q.Where(New TField("Suc_Id"), OperadoresFiltros.fiIN, New TConjunto(pSucursales))
+            Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Q.Where(New TField("Suc_Id"), OperadoresFiltros.En, New TConjunto(pSucursales))
 
             If Q.Open() Then
                 If Q.RowCount > 0 Then
@@ -237,17 +237,17 @@ Partial Public Class TSucursal
             Q1.From(New TFrom("Sucursal", "B", True))
             Q1.From(New TFrom("Seg_Sucursal_X_Usuario", "C", True))
 
-            Q1.Where(New TField("C", "Usuario_ID"), OperadoresFiltros.fiIgual, New TValue(pUsuario_Id))
+            Q1.Where(New TField("C", "Usuario_ID"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
 
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("B", "Emp_Id"))
-            Q1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("C", "Emp_Id"))
-            Q1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.fiIgual, New TField("C", "Suc_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Q1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Q1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
             Dim Primero As Boolean = True
 
             ' An empty filter adds no name condition.
             If pFiltro <> String.Empty Then
-                Q1.Where(New TField("B", "Suc_Nombre"), OperadoresFiltros.fiLike, New TConjunto(pFiltro))
+                Q1.Where(New TField("B", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pFiltro))
             End If
 
             If Trim(pSucursales) <> String.Empty Then
@@ -261,8 +261,8 @@ Partial Public Class TSucursal
                     ' An item with no "-" leaves Partes(1) out of range; the exception is caught
                     ' below and the method returns False.
                     Dim Partes() As String = Item.Split("-"c)
-                    Dim WEmpresa As New TWhere(New TField("B", "Emp_Id"), OperadoresFiltros.fiIgual, New TValue(Partes(0)), Nothing)
-                    Dim WSucursal As New TWhere(New TField("B", "Suc_Id"), OperadoresFiltros.fiIgual, New TValue(Partes(1)), Nothing)
+                    Dim WEmpresa As New TWhere(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Partes(0)), Nothing)
+                    Dim WSucursal As New TWhere(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Partes(1)), Nothing)
                     ' Primero is True only for the first pair, so the first WhereOR call is told
                     ' it opens the group.
                     Q1.WhereOR(WEmpresa, WSucursal, Primero)
@@ -311,18 +311,18 @@ Partial Public Class TSucursal
             Q1.From(New TFrom("Parametro_Sucursal", "C", True))
             Q1.From(New TFrom("Parametro_Sucursal", "D", True))
 
-            Q1.Where(New TField("B", "Usuario_ID"), OperadoresFiltros.fiIgual, New TValue(pUsuario_Id))
+            Q1.Where(New TField("B", "Usuario_ID"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             ' A branch needs both a Latitud row and a Longitud row to be listed.
-            Q1.Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.fiIgual, New TValue("Latitud"))
-            Q1.Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.fiIgual, New TValue("Longitud"))
+            Q1.Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Latitud"))
+            Q1.Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Longitud"))
 
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("B", "Emp_Id"))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("C", "Emp_Id"))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("D", "Emp_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
 
-            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.fiIgual, New TField("B", "Suc_ID"))
-            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.fiIgual, New TField("C", "Suc_ID"))
-            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.fiIgual, New TField("D", "Suc_ID"))
+            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("B", "Suc_ID"))
+            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("C", "Suc_ID"))
+            Q1.Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("D", "Suc_ID"))
 
             If Q1.Open() Then
                 _Eof = (Q1.RowCount <= 0)
@@ -367,16 +367,16 @@ Partial Public Class TSucursal
             ' none does not appear.
             Q1.From(New TFrom("Caja_Cierre", "C", True))
 
-            Q1.Where(New TField("B", "Usuario_ID"), OperadoresFiltros.fiIgual, New TValue(pUsuario_Id))
+            Q1.Where(New TField("B", "Usuario_ID"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
 
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("B", "Emp_Id"))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("C", "Emp_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 
-            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.fiIgual, New TField("B", "Suc_Id"))
-            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.fiIgual, New TField("C", "Suc_Id"))
+            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             ' Builds an eight-digit yyyyMMdd text for today, so only closings opened from today on
             ' are summed.
-            Q1.Where(New TField("C", "Cierre_Fecha_Apertura"), OperadoresFiltros.fiMayorIgual, New TValue(Format(Today.Year, "0000") + Format(Today.Month, "00") + Format(Today.Day, "00")))
+            Q1.Where(New TField("C", "Cierre_Fecha_Apertura"), OperadoresFiltros.MayorOIgual, New TValue(Format(Today.Year, "0000") + Format(Today.Month, "00") + Format(Today.Day, "00")))
 
             ' Grouping by company and branch gives one Valores row per branch.
             Q1.GroupBy("A", "Emp_Id")

@@ -74,9 +74,9 @@ Partial Public Class TSucursal
             Q.SpName = "Rep_Ventas_x_Sucursal_Detallado_Tesoreria"
 
             'paso de parametros - opcional, si el SP no lleva parametros no es necesario
-            Q.Param(New TValue(pUsuario_Id), TTipoParamSP.Entrada)
-            Q.Param(New TValue(pfechaIni), TTipoParamSP.Entrada)
-            Q.Param(New TValue(pfechaFin), TTipoParamSP.Entrada)
+            Q.Param(New TValue(pUsuario_Id), TTipoParamSP.Input)
+            Q.Param(New TValue(pfechaIni), TTipoParamSP.Input)
+            Q.Param(New TValue(pfechaFin), TTipoParamSP.Input)
 
             'Ejecucion del SP
             If Q.Execute Then
@@ -107,21 +107,21 @@ Partial Public Class TSucursal
     Public Function Tesoreria_Retiros_List(pUsuario_Id As Integer) As Boolean
         Try
             'Sucursal
-            Dim j As New TJoin(TTipoJoin.Inner_Join, "Seg_Sucursal_X_Usuario", "B", True)
+            Dim j As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_X_Usuario", "B", True)
             With j
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             End With
 
             'Cajas Cierre
-            Dim j1 As New TJoin(TTipoJoin.Inner_Join, "Caja_Cierre", "C", True)
+            Dim j1 As New TJoin(TTipoJoin.Inner, "Caja_Cierre", "C", True)
             With j1
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             End With
 
             'Retiros
-            Dim j2 As New TJoin(TTipoJoin.Left_Join, "Caja_Cierre_Retiro", "R", True)
+            Dim j2 As New TJoin(TTipoJoin.Left, "Caja_Cierre_Retiro", "R", True)
             With j2
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("R", "Emp_Id"))
                 .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("R", "Suc_Id"))
@@ -147,11 +147,11 @@ Partial Public Class TSucursal
 
                 .Where(New TField("B", "Usuario_ID"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
                 'Muestra el total de retiros hechos en el dia
-                Q.Where(New TField("C", "Cierre_Fecha_Apertura"), OperadoresFiltros.mayorqueigual, New TValue(Format(Today.Year, "0000") & Format(Today.Month, "00") & Format(Today.Day, "00")))
+                Q.Where(New TField("C", "Cierre_Fecha_Apertura"), OperadoresFiltros.MayorOIgual, New TValue(Format(Today.Year, "0000") & Format(Today.Month, "00") & Format(Today.Day, "00")))
                 ' Keeps withdrawals with status "DE" and also closings with no withdrawal at all,
                 ' whose status comes back null through the left join.
                 .WhereOR(New TField("R", "Retiro_Estado"), OperadoresFiltros.Igual, New TValue("DE"))
-                .WhereOR(New TField("R", "Retiro_Estado"), OperadoresFiltros.Es, New TValue("NULL"))
+                .WhereOR(New TField("R", "Retiro_Estado"), OperadoresFiltros.Igual, New TValue("NULL"))
                 ' Grouping by company and branch gives one row per branch.
                 Q.GroupBy("A", "Emp_Id")
                 Q.GroupBy("A", "Suc_Id")

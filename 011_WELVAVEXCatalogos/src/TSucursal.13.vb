@@ -14,12 +14,12 @@ Partial Public Class TSucursal
 
             Dim sp As New TStoreProcedure(_Transaccion.Conexion)
             sp.SpName = "CU_Copiar_Datos_Sucursal_Bodega"
-            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pBodega_Origen_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pTipo_Copia), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pSuc_Destino_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(pBodega_Destino_Id), TTipoParamSP.Entrada)
+            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(pBodega_Origen_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(pTipo_Copia), TTipoParamSP.Input)
+            sp.Param(New TValue(pSuc_Destino_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(pBodega_Destino_Id), TTipoParamSP.Input)
 
 
             If (Not sp.Execute) Then

@@ -14,14 +14,14 @@ Partial Public Class TSucursal
             Dim Rol_Ver_Todas As Boolean = False
 
             Dim jnR As New TJoin(TTipoJoin.INNER, "Seg_Rol", "B", True)
-            jnR.Where(New TField("A", "Rol_Id"), OperadoresFiltros.oIgual, New TField("B", "Rol_Id"))
+            jnR.Where(New TField("A", "Rol_Id"), OperadoresFiltros.Igual, New TField("B", "Rol_Id"))
 
             Dim qR As New TQuery(Me._Transaccion.Conexion)
             qR.Selected(New TField("A", "Rol_Id"))
             qR.Selected(New TField("B", "Rol_Ver_Todas_Sucursal_Rep"))
             qR.From(New TFrom("Seg_Usuario", "A", True))
             qR.From(jnR)
-            qR.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.oIgual, New TValue(Param.Id))
+            qR.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             ' If the user or their role row is missing, Rol_Id stays 0 and Rol_Ver_Todas stays
             ' False. The user then falls into the per-user branch and sees only stores assigned to
@@ -37,46 +37,46 @@ Partial Public Class TSucursal
 
 
             Dim jnNivel1 As New TJoin(TTipoJoin.INNER, "Nivel1", "B", True)
-            jnNivel1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TField("B", "Emp_Id"))
+            jnNivel1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 
             Dim jnNivel2 As New TJoin(TTipoJoin.INNER, "Nivel2", "C", True)
-            jnNivel2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.oIgual, New TField("C", "Emp_Id"))
-            jnNivel2.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.oIgual, New TField("C", "Nivel1_Id"))
+            jnNivel2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            jnNivel2.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
 
             Dim jnNivel3 As New TJoin(TTipoJoin.INNER, "Nivel3", "D", True)
-            jnNivel3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.oIgual, New TField("D", "Emp_Id"))
-            jnNivel3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.oIgual, New TField("D", "Nivel1_Id"))
-            jnNivel3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.oIgual, New TField("D", "Nivel2_Id"))
+            jnNivel3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            jnNivel3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+            jnNivel3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
 
             Dim jnSucursal As New TJoin(TTipoJoin.INNER, "Sucursal", "E", True)
-            jnSucursal.Where(New TField("D", "Emp_Id"), OperadoresFiltros.oIgual, New TField("E", "Emp_Id"))
+            jnSucursal.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             ' Level ids are composite keys, so each level joins on all of its parent ids plus
             ' Emp_Id.
-            jnSucursal.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.oIgual, New TField("E", "Nivel1_Id"))
-            jnSucursal.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.oIgual, New TField("E", "Nivel2_Id"))
-            jnSucursal.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.oIgual, New TField("E", "Nivel3_Id"))
+            jnSucursal.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
+            jnSucursal.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel2_Id"))
+            jnSucursal.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
 
             Dim jnSegSucXusu As New TJoin(TTipoJoin.INNER, "Seg_Sucursal_x_Usuario", "F", True)
-            jnSegSucXusu.Where(New TField("E", "Emp_Id"), OperadoresFiltros.oIgual, New TField("F", "Emp_Id"))
-            jnSegSucXusu.Where(New TField("E", "Suc_Id"), OperadoresFiltros.oIgual, New TField("F", "Suc_Id"))
+            jnSegSucXusu.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            jnSegSucXusu.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
 
             Dim jCadena As New TJoin(TTipoJoin.INNER, "Cadena", "G", True)
-            jCadena.Where(New TField("E", "Emp_Id"), OperadoresFiltros.oIgual, New TField("G", "Emp_Id"))
-            jCadena.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.oIgual, New TField("G", "Cadena_Id"))
+            jCadena.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            jCadena.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.Igual, New TField("G", "Cadena_Id"))
 
             Dim jTipoSuc As New TJoin(TTipoJoin.INNER, "Tipo_Sucursal", "H", True)
-            jTipoSuc.Where(New TField("E", "Emp_Id"), OperadoresFiltros.oIgual, New TField("H", "Emp_Id"))
-            jTipoSuc.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.oIgual, New TField("H", "TipoSucursal_Id"))
+            jTipoSuc.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            jTipoSuc.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("H", "TipoSucursal_Id"))
 
             Dim jNZona As New TJoin(TTipoJoin.INNER, "Zona", "I", True)
-            jNZona.Where(New TField("E", "Emp_Id"), OperadoresFiltros.oIgual, New TField("I", "Emp_Id"))
-            jNZona.Where(New TField("E", "Zona_Id"), OperadoresFiltros.oIgual, New TField("I", "Zona_Id"))
+            jNZona.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+            jNZona.Where(New TField("E", "Zona_Id"), OperadoresFiltros.Igual, New TField("I", "Zona_Id"))
 
             ' Matches the store's chain; filtering on Rol_Id then keeps every store of every chain
             ' tied to the role.
             Dim jnSegCadenaXRol As New TJoin(TTipoJoin.INNER, "Seg_Cadena_x_Rol", "J", True)
-            jnSegCadenaXRol.Where(New TField("E", "Emp_Id"), OperadoresFiltros.oIgual, New TField("J", "Emp_Id"))
-            jnSegCadenaXRol.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.oIgual, New TField("J", "Cadena_Id"))
+            jnSegCadenaXRol.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+            jnSegCadenaXRol.Where(New TField("E", "Cadena_Id"), OperadoresFiltros.Igual, New TField("J", "Cadena_Id"))
 
             ' The query object is reused, so the role query's fields, tables and filters must be
             ' cleared first or they would mix into the store query.
@@ -117,21 +117,21 @@ Partial Public Class TSucursal
 
             ' Zero means no company filter.
             If pEmp_Id <> 0 Then
-                qR.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(pEmp_Id))
+                qR.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             End If
 
             If Rol_Ver_Todas = True Then
-                qR.Where(New TField("J", "Rol_Id"), OperadoresFiltros.oIgual, New TValue(Rol_Id))
+                qR.Where(New TField("J", "Rol_Id"), OperadoresFiltros.Igual, New TValue(Rol_Id))
             Else
 
-                qR.Where(New TField("F", "Usuario_Id"), OperadoresFiltros.oIgual, New TValue(Param.Id))
+                qR.Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
             ' Rows whose level ids are 0 and stores with Suc_Id of 0 or less are left out.
-            qR.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.oDistinto, New TValue(0))
-            qR.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.oDistinto, New TValue(0))
-            qR.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.oDistinto, New TValue(0))
-            qR.Where(New TField("E", "Suc_Id"), OperadoresFiltros.oMayor, New TValue(0))
+            qR.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            qR.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            qR.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            qR.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
             qR.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
             qR.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
             qR.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)

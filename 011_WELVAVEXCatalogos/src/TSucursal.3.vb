@@ -15,54 +15,54 @@ Partial Public Class TSucursal
 
             ' Level rows with id 0 are excluded at every level, so they never appear in the
             ' hierarchy.
-            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Nivel1", "B", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Nivel1", "B", True)
             With Join1
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.DiferenteA, New TValue(0))
+                .Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End With
-            Dim Join2 As New TJoin(TTipoJoin.LeftJoin, "Nivel2", "C", True)
+            Dim Join2 As New TJoin(TTipoJoin.Left, "Nivel2", "C", True)
             With Join2
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
-                .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.DiferenteA, New TValue(0))
+                .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End With
-            Dim Join3 As New TJoin(TTipoJoin.LeftJoin, "Nivel3", "D", True)
+            Dim Join3 As New TJoin(TTipoJoin.Left, "Nivel3", "D", True)
             With Join3
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
                 .Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
-                .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.DiferenteA, New TValue(0))
+                .Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End With
-            Dim Join4 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "E", True)
+            Dim Join4 As New TJoin(TTipoJoin.Left, "Sucursal", "E", True)
             With Join4
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 .Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
                 .Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
                 .Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
             End With
-            Dim Join5 As New TJoin(TTipoJoin.LeftJoin, "Seg_Sucursal_x_Usuario", "F", True)
+            Dim Join5 As New TJoin(TTipoJoin.Left, "Seg_Sucursal_x_Usuario", "F", True)
             With Join5
                 .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
             End With
-            Dim Join6 As New TJoin(TTipoJoin.LeftJoin, "Cadena", "G", True)
+            Dim Join6 As New TJoin(TTipoJoin.Left, "Cadena", "G", True)
             With Join6
                 .Where(New TField("G", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("G", "Cadena_Id"), OperadoresFiltros.Igual, New TField("E", "Cadena_Id"))
             End With
-            Dim Join7 As New TJoin(TTipoJoin.LeftJoin, "Tipo_Sucursal", "H", True)
+            Dim Join7 As New TJoin(TTipoJoin.Left, "Tipo_Sucursal", "H", True)
             With Join7
                 .Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("H", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("E", "TipoSucursal_Id"))
             End With
-            Dim Join8 As New TJoin(TTipoJoin.LeftJoin, "Zona", "I", True)
+            Dim Join8 As New TJoin(TTipoJoin.Left, "Zona", "I", True)
             With Join8
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("I", "Zona_Id"), OperadoresFiltros.Igual, New TField("E", "Zona_Id"))
             End With
 
             ' A branch with no PF_Id 0 row here is kept, and its Activo reads 0.
-            Dim Join9 As New TJoin(TTipoJoin.LeftJoin, "Precio_Futuro_Det_Sucursal", "J", True)
+            Dim Join9 As New TJoin(TTipoJoin.Left, "Precio_Futuro_Det_Sucursal", "J", True)
             With Join9
                 .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("J", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
@@ -116,13 +116,13 @@ Partial Public Class TSucursal
             End If
             ' A missing branch leaves E.Suc_Id null, and null <> 0 is not true. So this also
             ' removes level paths that have no branch.
-            Qy.Where(New TField("E", "Suc_Id"), OperadoresFiltros.DiferenteA, New TValue(0))
+            Qy.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
-            Qy.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Asc)
-            Qy.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Asc)
-            Qy.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Asc)
-            Qy.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Asc)
-            Qy.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Asc)
+            Qy.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+            Qy.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+            Qy.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+            Qy.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+            Qy.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Qy.Open Then
                 _Eof = (Qy.RowCount <= 0)
@@ -245,7 +245,7 @@ Partial Public Class TSucursal
             Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
             If _Todas Then
-                Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.DiferenteA, New TValue(0))
+                Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             Else
                 Qy.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Qy.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
@@ -262,7 +262,7 @@ Partial Public Class TSucursal
             Qy.GroupBy("A", "Suc_Activo")
 
 
-            Qy.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Asc)
+            Qy.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Qy.Open Then
                 ' The aliases Id, Nombre and Activo set in Selected must match these column names.

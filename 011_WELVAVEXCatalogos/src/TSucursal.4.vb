@@ -28,7 +28,7 @@ Partial Public Class TSucursal
                 .From(New TFrom("Sucursal", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
                 ' Only positive ids are listed. Rows with id 0 or below are always left out.
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor_Que, New TValue(0))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
                 .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(pParam.Cadena))
                 ' The active filter is added only when Activo is True. Passing False returns
                 ' active and inactive branches alike, not only the inactive ones.

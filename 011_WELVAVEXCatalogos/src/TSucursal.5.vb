@@ -139,7 +139,7 @@ Partial Public Class TSucursal
             If Param.TipoFiltro = TParam.Codigo Then
                 q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                q.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Contenido, New TConjunto(Param.Nombre))
+                q.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
             ' An empty Zonas skips the zone filter; Visual Basic string comparison treats
@@ -199,7 +199,7 @@ Partial Public Class TSucursal
             If Param.TipoFiltro = TParam.Codigo Then
                 q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                q.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Contenido, New TConjunto(Param.Nombre))
+                q.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
             End If
 
             If Not Param.Zonas = "" Then

@@ -32,7 +32,7 @@ Partial Public Class TSucursal
                         ' Administrative branches see only the administrative branches of their
                         ' own company and chain, including themselves.
                         A.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Reg.Cadena_Id))
-                        A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+                        A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
                         If A.Open Then
                             _Eof = A.RowCount <= 0
@@ -54,7 +54,7 @@ Partial Public Class TSucursal
                         A.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
                         A.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Reg.Cadena_Id))
                         A.Where(New TField("A", "Suc_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Suc.Operativa))
-                        A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+                        A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
                         If A.Open Then
                             _Eof = A.RowCount <= 0
@@ -131,9 +131,9 @@ Partial Public Class TSucursal
             If Param.TipoFiltro = TParam.ID Then
                 A.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                A.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                A.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
-            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If A.Open Then
                 Lst = (From Fila In A.Data.Rows Select New TRegSucursal With {.Suc_Id = Fila("Id"), .Nombre = Fila("Nombre"), .Cedi = Fila("SucCedi")}).ToList
@@ -181,9 +181,9 @@ Partial Public Class TSucursal
             If Param.TipoFiltro = TParam.ID Then
                 A.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                A.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                A.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
-            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If A.Open Then
                 Lst = (From Fila In A.Data.Rows Select New TRegSucursal With {.Suc_Id = Fila("Id"), .Nombre = Fila("Nombre"), .Cedi = Fila("SucCedi")}).ToList
@@ -212,7 +212,7 @@ Partial Public Class TSucursal
             A.From(New TFrom("Sucursal", "A", True))
             A.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             A.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
-            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+            A.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If A.Open Then
                 _Eof = A.RowCount <= 0

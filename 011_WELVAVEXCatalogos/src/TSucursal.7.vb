@@ -74,7 +74,7 @@ Partial Public Class TSucursal
             If Param.TipoFiltro = TParam.Codigo Then
                 Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Qry.Where(New TField("Suc_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Qry.Where(New TField("Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
@@ -173,7 +173,7 @@ Partial Public Class TSucursal
 
             Qry.From(New TFrom("Sucursal", "A", True))
             Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            Qry.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+            Qry.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Qry.Open Then
                 _Eof = Qry.RowCount <= 0
@@ -218,7 +218,7 @@ Partial Public Class TSucursal
                 Qry.Where(New TField("Zona_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_Id))
             End If
 
-            Qry.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.ASC)
+            Qry.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Qry.Open Then
                 _Eof = Qry.RowCount <= 0

@@ -33,25 +33,25 @@ Partial Public Class TSucursal
             ' are listed.
             Sql.From(New TFrom("Seg_Sucursal_x_Usuario", "B", True))
 
-            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Suc_Id > 0 leaves out rows with id 0 or below; every query here applies the same
             ' rule.
-            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Mayor, New TValue(0))
-            Sql.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros._Igual, New TValue(Param.EsCedi))
+            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+            Sql.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
 
-            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Sql.Where(New TField("B", "Usuario_Id"), OperadoresFiltros._Igual, New TValue(_Usuario.Usuario_Id))
+            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Sql.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Usuario.Usuario_Id))
 
             ' Any other TipoFiltro value adds no filter, so all the user's branches in the company
             ' are listed.
             If Param.TipoFiltro = TParam._Codigo Then
-                Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam._Nombre Then
-                Sql.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            Sql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden._Asc)
+            Sql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Sql.Open Then
 
@@ -98,15 +98,15 @@ Partial Public Class TSucursal
                             Sql.Selected(New TField("A", _Fields.Suc_Nombre, "Nombre"))
 
                             Sql.From(New TFrom(_Tabla, "A", True))
-                            Sql.Where(New TField("A", _Fields.Emp_Id), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                            Sql.Where(New TField("A", _Fields.Suc_Id), OperadoresFiltros._Mayor, New TValue(0))
-                            Sql.Where(New TField("A", _Fields.Suc_Tipo), OperadoresFiltros._Igual, New TValue(TTipo_Suc._Central))
-                            Sql.Where(New TField("A", _Fields.Suc_Activo), OperadoresFiltros._Igual, New TValue(1))
+                            Sql.Where(New TField("A", _Fields.Emp_Id), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            Sql.Where(New TField("A", _Fields.Suc_Id), OperadoresFiltros.Mayor, New TValue(0))
+                            Sql.Where(New TField("A", _Fields.Suc_Tipo), OperadoresFiltros.Igual, New TValue(TTipo_Suc._Central))
+                            Sql.Where(New TField("A", _Fields.Suc_Activo), OperadoresFiltros.Igual, New TValue(1))
                             ' .Cadena_Id is the origin branch's chain, read through the With
                             ' block; Emp_Id comes from _Cols.
-                            Sql.Where(New TField("A", _Fields.Cadena_Id), OperadoresFiltros._Igual, New TValue(.Cadena_Id))
+                            Sql.Where(New TField("A", _Fields.Cadena_Id), OperadoresFiltros.Igual, New TValue(.Cadena_Id))
 
-                            Sql.OrdenBy(New TField("A", _Fields.Suc_Nombre), TipoOrden._Asc)
+                            Sql.OrdenBy(New TField("A", _Fields.Suc_Nombre), TipoOrden.Ascendente)
 
                             If Sql.Open Then
                                 _Eof = Sql.RowCount <= 0
@@ -126,13 +126,13 @@ Partial Public Class TSucursal
                             Sql.Selected(New TField("A", _Fields.Suc_Nombre, "Nombre"))
 
                             Sql.From(New TFrom(_Tabla, "A", True))
-                            Sql.Where(New TField("A", _Fields.Emp_Id), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                            Sql.Where(New TField("A", _Fields.Suc_Id), OperadoresFiltros._Mayor, New TValue(0))
-                            Sql.Where(New TField("A", _Fields.Cadena_Id), OperadoresFiltros._Igual, New TValue(.Cadena_Id))
-                            Sql.Where(New TField("A", _Fields.Suc_Tipo), OperadoresFiltros._Igual, New TValue(TTipo_Suc._Cadena))
-                            Sql.Where(New TField("A", _Fields.Suc_Activo), OperadoresFiltros._Igual, New TValue(1))
+                            Sql.Where(New TField("A", _Fields.Emp_Id), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            Sql.Where(New TField("A", _Fields.Suc_Id), OperadoresFiltros.Mayor, New TValue(0))
+                            Sql.Where(New TField("A", _Fields.Cadena_Id), OperadoresFiltros.Igual, New TValue(.Cadena_Id))
+                            Sql.Where(New TField("A", _Fields.Suc_Tipo), OperadoresFiltros.Igual, New TValue(TTipo_Suc._Cadena))
+                            Sql.Where(New TField("A", _Fields.Suc_Activo), OperadoresFiltros.Igual, New TValue(1))
 
-                            Sql.OrdenBy(New TField("A", _Fields.Suc_Nombre), TipoOrden._Asc)
+                            Sql.OrdenBy(New TField("A", _Fields.Suc_Nombre), TipoOrden.Ascendente)
 
                             If Sql.Open Then
                                 _Eof = Sql.RowCount <= 0
@@ -152,10 +152,10 @@ Partial Public Class TSucursal
 
                             Sql.From(New TFrom("Sucursal", "A", True))
 
-                            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                            Sql.Where(New TField("A", "Suc_Tipo"), OperadoresFiltros._Igual, New TValue(TTipo_Suc._Punto))
-                            Sql.Where(New TField("A", "Suc_Activo"), OperadoresFiltros._Igual, New TValue(1))
+                            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                            Sql.Where(New TField("A", "Suc_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Suc._Punto))
+                            Sql.Where(New TField("A", "Suc_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
                             If Sql.Open Then
                                 _Eof = Sql.RowCount <= 0
@@ -199,23 +199,23 @@ Partial Public Class TSucursal
 
             ' Although E is a left join, the WHERE filter on F needs E's columns to match, so
             ' companies without branches still drop out.
-            Dim Sucursal = New TJoin(TTipoJoin._Left, "Sucursal", "E", True)
-            Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            Sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros._Mayor, New TValue(0))
+            Dim Sucursal = New TJoin(TTipoJoin.Left, "Sucursal", "E", True)
+            Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            Sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
             ' Left join: branches with no row in LDCOM_Alerta_x_Sucursal are still returned,
             ' with a null J.Suc_Id.
-            Dim Alertas = New TJoin(TTipoJoin._Left, "LDCOM_Alerta_x_Sucursal", "J", True)
-            Alertas.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("J", "Emp_Id"))
-            Alertas.Where(New TField("E", "Suc_Id"), OperadoresFiltros._Igual, New TField("J", "Suc_Id"))
+            Dim Alertas = New TJoin(TTipoJoin.Left, "LDCOM_Alerta_x_Sucursal", "J", True)
+            Alertas.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+            Alertas.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("J", "Suc_Id"))
 
-            Dim Seg_Sucursal_x_Usuario = New TJoin(TTipoJoin._Left, "Seg_Sucursal_x_Usuario", "F", True)
-            Seg_Sucursal_x_Usuario.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-            Seg_Sucursal_x_Usuario.Where(New TField("E", "Suc_Id"), OperadoresFiltros._Igual, New TField("F", "Suc_Id"))
+            Dim Seg_Sucursal_x_Usuario = New TJoin(TTipoJoin.Left, "Seg_Sucursal_x_Usuario", "F", True)
+            Seg_Sucursal_x_Usuario.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            Seg_Sucursal_x_Usuario.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
 
-            Dim TipoSucursal = New TJoin(TTipoJoin._Left, "Tipo_Sucursal", "H", True)
-            TipoSucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("H", "Emp_Id"))
-            TipoSucursal.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("H", "TipoSucursal_Id"))
+            Dim TipoSucursal = New TJoin(TTipoJoin.Left, "Tipo_Sucursal", "H", True)
+            TipoSucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            TipoSucursal.Where(New TField("E", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("H", "TipoSucursal_Id"))
 
             Dim Sql As New TQuery(_Transaccion.Conexion)
             With Sql
@@ -235,15 +235,15 @@ Partial Public Class TSucursal
                 .From(Seg_Sucursal_x_Usuario)
                 .From(TipoSucursal)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' Param.Id is a user id here, not a branch id. Because this filter sits in WHERE,
                 ' branches with no row in F for that user are dropped despite the left join.
-                .Where(New TField("F", "Usuario_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
-                .Where(New TField("E", "Suc_Activo"), OperadoresFiltros._Igual, New TValue(1))
+                .Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
+                .Where(New TField("E", "Suc_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
                 ' Rows are grouped by company name, then branch name.
-                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden._Asc)
-                .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden._Asc)
+                .OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
                 If .Open Then
                     _Eof = .RowCount <= 0
@@ -287,30 +287,30 @@ Partial Public Class TSucursal
             ' are left out.
             Sql.From(New TFrom("Tipo_Sucursal", "C", True))
 
-            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Mayor, New TValue(0))
-            Sql.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros._Igual, New TValue(Param.EsCedi))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+            Sql.Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
 
-            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Sql.Where(New TField("B", "Usuario_Id"), OperadoresFiltros._Igual, New TValue(_Usuario.Usuario_Id))
+            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sql.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Sql.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Usuario.Usuario_Id))
 
-            Sql.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Sql.Where(New TField("C", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("A", "TipoSucursal_Id"))
+            Sql.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sql.Where(New TField("C", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("A", "TipoSucursal_Id"))
 
             If Param.TipoFiltro = TParam._Codigo Then
-                Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam._Nombre Then
-                Sql.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros._Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' An empty Zonas string means no zone filter. Otherwise the string is passed to an IN
             ' condition on Zona_Id.
             If Not Param.Zonas = "" Then
-                Sql.Where(New TField("A", "Zona_Id"), OperadoresFiltros._In, New TConjunto(Param.Zonas))
+                Sql.Where(New TField("A", "Zona_Id"), OperadoresFiltros.En, New TConjunto(Param.Zonas))
             End If
 
-            Sql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden._Asc)
+            Sql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If Sql.Open Then
                 _Eof = Sql.RowCount <= 0

@@ -38,12 +38,12 @@ Partial Public Class TSucursal
                 If Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.CodigoNombre Then
                     ' Matches on the code followed directly by the name, so branch 12 named
                     ' "Centro" is searched as "12Centro". A single text box can then find a branch
                     ' by either part.
-                    .Where(New TField("convert(varchar,A.Suc_Id) + A.Suc_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("convert(varchar,A.Suc_Id) + A.Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 .OrdenBy(New TField("A", "Suc_Nombre"))
@@ -130,7 +130,7 @@ Partial Public Class TSucursal
                 If Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 ' The active filter is added only when Activo is True. With False, active and

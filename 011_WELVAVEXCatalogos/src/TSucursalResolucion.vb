@@ -643,12 +643,12 @@ Public Class TSucursalResolucion
             SQL.Where(New TField("B", "Resolucion_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
             ' Both dates are turned into yyyy-MM-dd text, which sorts the same as the dates.
             ' The strict comparison drops a pending range that expires today.
-            SQL.Where(New TDateTOString(New TField("B", "Resolucion_Fec_Vencimiento"), FormatoFechas.yyyyMMdd_Guion, ""),
-                                        OperadoresFiltros._Mayor,
-                                        New TDateTOString(New TField("", "Getdate()"), FormatoFechas.yyyyMMdd_Guion, ""))
+            SQL.Where(New TDateTOString(New TField("B", "Resolucion_Fec_Vencimiento"), FormatoFechas.YYYYMMdd, ""),
+                                        OperadoresFiltros.Mayor,
+                                        New TDateTOString(New TField("", "Getdate()"), FormatoFechas.YYYYMMdd, ""))
 
             ' Ascending Detalle_id makes Record_Load take the earliest-created pending range.
-            SQL.OrdenBy("B", "Detalle_id", TipoOrden._ASC)
+            SQL.OrdenBy("B", "Detalle_id", TipoOrden.Ascendente)
 
             If SQL.Open Then
 
@@ -753,9 +753,9 @@ Public Class TSucursalResolucion
             ' The strict comparison on day text leaves a range that expires today untouched.
             ' It expires from the next day on. Rows already IN also match, which only
             ' refreshes their Fec_Ult_Actualizacion.
-            SQL.Where(New TDateTOString(New TField("Resolucion_Fec_Vencimiento"), FormatoFechas.yyyyMMdd_Guion, ""),
-                      OperadoresFiltros._Menor,
-                      New TDateTOString(New TField("", "Getdate()"), FormatoFechas.yyyyMMdd_Guion, ""))
+            SQL.Where(New TDateTOString(New TField("Resolucion_Fec_Vencimiento"), FormatoFechas.YYYYMMdd, ""),
+                      OperadoresFiltros.Menor,
+                      New TDateTOString(New TField("", "Getdate()"), FormatoFechas.YYYYMMdd, ""))
 
             If Not SQL.Execute Then
                 Throw New Exception(SQL.MSG_Error)

@@ -211,7 +211,7 @@ Public Class TTaller
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Taller_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Taller_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Taller_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
 

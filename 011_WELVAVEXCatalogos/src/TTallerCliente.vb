@@ -215,7 +215,7 @@ Public Class TTallerCliente
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Ascii_like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
             End With

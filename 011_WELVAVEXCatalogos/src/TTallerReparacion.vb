@@ -254,7 +254,7 @@ Public Class TTallerReparacion
                 .Selected(New TField("A", "Cliente_Nombre", "Cliente"))
                 .Selected(New TField("A", "Articulo_Nombre", "Artículo"))
                 .Selected(TCase)
-                .Selected(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.DDMMAAAA, "Fecha"))
+                .Selected(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
 
                 .From(New TFrom("Taller_Reparacion", " A", True))
                 .Where(New TField("A", "Emp_Id"), , New TValue(Param.Empresa))
@@ -267,8 +267,8 @@ Public Class TTallerReparacion
                 ' given in that form. Year, month and day in fixed width make text order match
                 ' date order, and the time of day is dropped, so FechaHasta includes the whole
                 ' day.
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Menor_Igual_Que, New TValue(Param.FechaHasta))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MayorOIgual, New TValue(Param.FechaDesde))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MenorOIgual, New TValue(Param.FechaHasta))
 
                 ' At most one of id, client name or article name is added, chosen by TipoFiltro;
                 ' other values add nothing.
@@ -276,9 +276,9 @@ Public Class TTallerReparacion
                     Case WELVAVEX.AccesoTablas.TParam.NumericValue
                         .Where(New TField("A", "Reparacion_Id"), , New TValue(Param.Id))
                     Case WELVAVEX.AccesoTablas.TParam.TextSecuence
-                        .Where(New TField("A", "Cliente_Nombre"), Contenido_A, New TConjunto(Param.Nombre))
+                        .Where(New TField("A", "Cliente_Nombre"), Parecido, New TConjunto(Param.Nombre))
                     Case WELVAVEX.AccesoTablas.TParam.TextSecuenceNomArticulo
-                        .Where(New TField("A", "Articulo_Nombre"), Contenido_A, New TConjunto(Param.Articulo))
+                        .Where(New TField("A", "Articulo_Nombre"), Parecido, New TConjunto(Param.Articulo))
                 End Select
 
                 ' Returns True even when no rows match; callers check Eof. Col is reset, so it
@@ -318,7 +318,7 @@ Public Class TTallerReparacion
             ' Warranty end is the line's sale date plus Articulo_Tiempo_Garantia days. Example: an
             ' item with a 90 day warranty expires 90 days after the date on its detail line. The
             ' same expression object is selected by both halves of the union.
-            Dim DateAdd As New TDateADD(New TField("B", "Detalle_Fecha"), New TField("A", "Articulo_Tiempo_Garantia"), PartOfDate.dp_Day, "Fecha_Vence_Garantia")
+            Dim DateAdd As New TDateADD(New TField("B", "Detalle_Fecha"), New TField("A", "Articulo_Tiempo_Garantia"), PartOfDate.DD, "Fecha_Vence_Garantia")
 
             With QVentas
                 .Selected(New TField("A", "Emp_Id"))
@@ -353,7 +353,7 @@ Public Class TTallerReparacion
                     .Where(New TField("A", "Articulo_Modelo"), , New TValue(ArtTaller.Modelo))
                 End If
                 If ArtTaller.Nombre <> "" Then
-                    .Where(New TField("A", "Articulo_Nombre"), Contenido_A, New TConjunto(ArtTaller.Nombre))
+                    .Where(New TField("A", "Articulo_Nombre"), Parecido, New TConjunto(ArtTaller.Nombre))
                 End If
 
                 ' Tables are joined through these equalities in the WHERE clause, so a sale line
@@ -370,8 +370,8 @@ Public Class TTallerReparacion
                 ' #1/1/1900# marks "no date range". When Fecha_Venta_Del is set, Fecha_Venta_Al is
                 ' applied too and must also be set.
                 If ArtTaller.Fecha_Venta_Del <> #1/1/1900# Then
-                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), Mayor_Igual_Que, New TValue(ArtTaller.Fecha_Venta_Del))
-                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), Menor_Igual_Que, New TValue(ArtTaller.Fecha_Venta_Al))
+                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), MayorOIgual, New TValue(ArtTaller.Fecha_Venta_Del))
+                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), MenorOIgual, New TValue(ArtTaller.Fecha_Venta_Al))
                 End If
 
                 .Where(New TField("C", "Emp_Id"), , New TField("B", "Emp_Id"))
@@ -422,7 +422,7 @@ Public Class TTallerReparacion
                     .Where(New TField("A", "Articulo_Modelo"), , New TValue(ArtTaller.Modelo))
                 End If
                 If ArtTaller.Nombre <> "" Then
-                    .Where(New TField("A", "Articulo_Nombre"), Contenido_A, New TConjunto(ArtTaller.Nombre))
+                    .Where(New TField("A", "Articulo_Nombre"), Parecido, New TConjunto(ArtTaller.Nombre))
                 End If
 
                 .Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
@@ -435,8 +435,8 @@ Public Class TTallerReparacion
                 End If
 
                 If ArtTaller.Fecha_Venta_Del <> #1/1/1900# Then
-                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), Mayor_Igual_Que, New TValue(ArtTaller.Fecha_Venta_Del))
-                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), Menor_Igual_Que, New TValue(ArtTaller.Fecha_Venta_Al))
+                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), MayorOIgual, New TValue(ArtTaller.Fecha_Venta_Del))
+                    .Where(New TConvertToString(New TField("B", "Factura_Fecha")), MenorOIgual, New TValue(ArtTaller.Fecha_Venta_Al))
                 End If
 
                 .Where(New TField("C", "Emp_Id"), , New TField("B", "Emp_Id"))
@@ -634,7 +634,7 @@ Public Class TTallerReparacion
                 Dim TCase = New TCase(New TField("A", "Articulo_Garantia"), New TValue("spacer.gif"), "Garantía")
                 TCase.AddWhen(New TValue(1), New TValue("tick.png"))
                 .Selected(New TField("A", "Reparacion_Id", "Id"))
-                .Selected(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.DDMMAAAA, "Fecha"))
+                .Selected(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
                 .Selected(New TField("A", "Cliente_Nombre", "Cliente"))
                 .Selected(New TField("A", "Articulo_Nombre", "Artículo"))
                 .Selected(TCase)
@@ -652,13 +652,13 @@ Public Class TTallerReparacion
                 ElseIf Param.TipoElemento = 2 Then
                     .Where(New TField("A", "Articulo_Garantia"), , New TValue(False))
                 End If
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Menor_Igual_Que, New TValue(Param.FechaHasta))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MayorOIgual, New TValue(Param.FechaDesde))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MenorOIgual, New TValue(Param.FechaHasta))
                 If Param.Nombre <> "" Then
-                    .Where(New TField("A", "Cliente_Nombre"), Contenido_A, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Cliente_Nombre"), Parecido, New TConjunto(Param.Nombre))
                 End If
                 If Param.Articulo <> "" Then
-                    .Where(New TField("A", "Articulo_Nombre"), Contenido_A, New TConjunto(Param.Articulo))
+                    .Where(New TField("A", "Articulo_Nombre"), Parecido, New TConjunto(Param.Articulo))
                 End If
                 If .Open Then
                     _Eof = .RowCount <= 0
@@ -761,13 +761,13 @@ Public Class TTallerReparacion
 
                 ' Dates are compared as AAAAMMDD text, as in List, so FechaHasta includes the whole
                 ' day.
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.AAAAMMDD), Menor_Igual_Que, New TValue(pParam.FechaHasta))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MayorOIgual, New TValue(pParam.FechaDesde))
+                .Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), MenorOIgual, New TValue(pParam.FechaHasta))
                 If pParam.Nombre <> "" Then
-                    .Where(New TField("A", "Cliente_Nombre"), Contenido_A, New TConjunto(pParam.Nombre))
+                    .Where(New TField("A", "Cliente_Nombre"), Parecido, New TConjunto(pParam.Nombre))
                 End If
                 If pParam.Articulo <> "" Then
-                    .Where(New TField("A", "Articulo_Nombre"), Contenido_A, New TConjunto(pParam.Articulo))
+                    .Where(New TField("A", "Articulo_Nombre"), Parecido, New TConjunto(pParam.Articulo))
                 End If
                 If pParam.Id <> 0 Then
                     .Where(New TField("A", "Reparacion_Id"), , New TValue(pParam.Id))
@@ -779,7 +779,7 @@ Public Class TTallerReparacion
                 If pParam.TipoElemento = 1 Then
                     .Where(New TField("A", "Reparacion_Estado"), , New TValue(CInt(pParam.Estado)))
                 Else
-                    .Where(New TField("A", "Reparacion_Estado"), MayorQue, New TValue(CInt(pParam.Estado)))
+                    .Where(New TField("A", "Reparacion_Estado"), Mayor, New TValue(CInt(pParam.Estado)))
                 End If
 
                 If .Open Then
@@ -1056,9 +1056,9 @@ Public Class TTallerReparacion
     Private Function Consultar_Eventos_Bitacora() As DataSet
         Try
             With New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
-                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.dp_Year, "Ano"))
-                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.dp_Month, "Mes"))
-                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.dp_Day, "Dia"))
+                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.YYYY, "Ano"))
+                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.MM, "Mes"))
+                .Selected(New TDatePart(New TField("Bitacora_Fecha"), PartOfDate.DD, "Dia"))
                 .Selected(New TField("Bitacora_Evento"))
 
                 .From(New TFrom("Taller_Reparacion_Bitacora", True))
@@ -1066,9 +1066,9 @@ Public Class TTallerReparacion
                 .Where(New TField("Emp_Id"), , New TValue(_Cols.Emp_Id))
                 .Where(New TField("Taller_Id"), , New TValue(_Cols.Taller_Id))
                 .Where(New TField("Reparacion_Id"), , New TValue(_Cols.Reparacion_Id))
-                .OrdenBy("", "Ano", TipoOrden.ASC)
-                .OrdenBy("", "Mes", TipoOrden.ASC)
-                .OrdenBy("", "Dia", TipoOrden.ASC)
+                .OrdenBy("", "Ano", TipoOrden.Ascendente)
+                .OrdenBy("", "Mes", TipoOrden.Ascendente)
+                .OrdenBy("", "Dia", TipoOrden.Ascendente)
                 If .Open Then
                     Dim dtTmp As New DataSet
                     dtTmp.Tables.Add(.Data)

@@ -368,11 +368,11 @@ Public Class TTallerRepuesto
             osp.SpName = "TYS_Aplicar_Repuestos"
             ' Parameters are positional, so their order must match the procedure's parameter
             ' list. Aplicar_Repuestos and Desaplicar_Repuestos pass the same set.
-            osp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Taller_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Reparacion_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(pEsGarantia), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.IN_Param)
+            osp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Taller_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Reparacion_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(pEsGarantia), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Input)
             If osp.Execute Then
                 ox = True
             Else
@@ -394,11 +394,11 @@ Public Class TTallerRepuesto
             Dim osp As New TStoreProcedure(_Transaccion.Conexion)
             osp.ResultData = False
             osp.SpName = "TYS_Desaplicar_Repuestos"
-            osp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Taller_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Reparacion_Id), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(pEsGarantia), TTipoParamSP.IN_Param)
-            osp.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.IN_Param)
+            osp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Taller_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Reparacion_Id), TTipoParamSP.Input)
+            osp.Param(New TValue(pEsGarantia), TTipoParamSP.Input)
+            osp.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Input)
             If osp.Execute Then
                 ox = True
             Else

@@ -65,8 +65,8 @@ Public Class TTallerTecnico : Inherits TManagerTable
             MSql.SetValue("Tecnico_Nombre", New TValue(_Cols.Nombre))
             MSql.SetValue("Tecnico_Estado", New TValue(_Cols.Estado))
             MSql.SetValue("Tecnico_Fec_Actualizacion", New TValue(Now))
-            MSql.Where(New TField("Emp_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Emp_Id))
-            MSql.Where(New TField("Tecnico_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Tecnico_Id))
+            MSql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MSql.Where(New TField("Tecnico_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tecnico_Id))
 
             If MSql.Execute Then
                 Return True
@@ -86,8 +86,8 @@ Public Class TTallerTecnico : Inherits TManagerTable
         Try
             Dim MSql As New TDelete(_Transaccion.Conexion)
             MSql.Table = "Taller_Tecnico"
-            MSql.Where(New TField("Emp_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Emp_Id))
-            MSql.Where(New TField("Tecnico_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Tecnico_Id))
+            MSql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MSql.Where(New TField("Tecnico_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tecnico_Id))
 
             If MSql.Execute Then
                 Return True
@@ -119,8 +119,8 @@ Public Class TTallerTecnico : Inherits TManagerTable
             MSql.Selected(New TField("A", "Tecnico_Fec_Actualizacion"))
             MSql.From(New TFrom("Taller_Tecnico", "A", True))
 
-            MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Emp_Id))
-            MSql.Where(New TField("A", "Tecnico_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Tecnico_Id))
+            MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            MSql.Where(New TField("A", "Tecnico_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tecnico_Id))
 
             If MSql.Open Then
                 If MSql.RowCount > 0 Then
@@ -160,12 +160,12 @@ Public Class TTallerTecnico : Inherits TManagerTable
             MSql.Selected(New TField("A", "Tecnico_Id", "Id"))
             MSql.Selected(New TField("A", "Tecnico_Nombre", "Nombre"))
             MSql.From(New TFrom("Taller_Tecnico", "A", True))
-            MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Ig, New TValue(Param.Empresa))
+            MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.PorID Then
-                MSql.Where(New TField("A", "Tecnico_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Tecnico_Id))
+                MSql.Where(New TField("A", "Tecnico_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tecnico_Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.PorNombre Then
-                MSql.Where(New TField("A", "Tecnico_Nombre"), OperadoresFiltros.Se, New TConjunto(Param.Nombre))
+                MSql.Where(New TField("A", "Tecnico_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If MSql.Open Then
@@ -206,13 +206,13 @@ Public Class TTallerTecnico : Inherits TManagerTable
             MSql.From(New TFrom("Taller", "B", True))
             MSql.From(New TFrom("Taller_Tecnico", "C", True))
 
-            MSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Ig, New TField("A", "Emp_Id"))
-            MSql.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Ig, New TField("B", "Emp_Id"))
-            MSql.Where(New TField("C", "Taller_Id"), OperadoresFiltros.Ig, New TField("B", "Taller_Id"))
+            MSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            MSql.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            MSql.Where(New TField("C", "Taller_Id"), OperadoresFiltros.Igual, New TField("B", "Taller_Id"))
 
-            MSql.OrdenBy("A", "Emp_Nombre", TipoOrden.ASC)
-            MSql.OrdenBy("B", "Taller_Nombre", TipoOrden.ASC)
-            MSql.OrdenBy("C", "Tecnico_Nombre", TipoOrden.ASC)
+            MSql.OrdenBy("A", "Emp_Nombre", TipoOrden.Ascendente)
+            MSql.OrdenBy("B", "Taller_Nombre", TipoOrden.Ascendente)
+            MSql.OrdenBy("C", "Tecnico_Nombre", TipoOrden.Ascendente)
 
             If MSql.Open Then
                 _Eof = MSql.RowCount <= 0
@@ -255,7 +255,7 @@ Public Class TTallerTecnico : Inherits TManagerTable
         Dim MSql As New TQuery(_Transaccion.Conexion)
         MSql.Selected(New TMax(New TField("A", "Tecnico_Id"), "Maximo"))
         MSql.From(New TFrom("Taller_Tecnico", "A", True))
-        MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Cols.Emp_Id))
+        MSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If MSql.Open Then
             ' MAX returns null when the company has no technicians yet, so numbering starts at 1.

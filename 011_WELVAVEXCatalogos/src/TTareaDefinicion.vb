@@ -241,7 +241,7 @@ Public Class TTareaDefinicion
             If Param.TipoFiltro = TParam.Id Then
                 Query.Where(New TField("A", "Tarea_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Tarea_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Tarea_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Query.Open Then

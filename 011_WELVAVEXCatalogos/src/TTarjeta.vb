@@ -226,7 +226,7 @@ Public Class TTarjeta
             ' At most one extra filter is applied. Any other TipoFiltro value lists every card of
             ' the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Tarjeta_Nombre"), OperadoresFiltros.iLike, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Tarjeta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Activo Then
@@ -272,7 +272,7 @@ Public Class TTarjeta
 
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New TField("A", "Tarjeta_Nombre"), OperadoresFiltros.iLike, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Tarjeta_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Sql.Where(New TField("A", "Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Activo Then

@@ -73,9 +73,9 @@ Public Class TTarjetaRango
                 .Table = "Tarjeta_Rango"
                 .SetValue("Rango_Final", New TValue(_Cols.Rango_Final))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Tarjeta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Tarjeta_Id))
-                .Where(New TField("Rango_Inicial"), OperadoresFiltros._Igual, New TValue(_Cols.Rango_Inicial))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Id))
+                .Where(New TField("Rango_Inicial"), OperadoresFiltros.Igual, New TValue(_Cols.Rango_Inicial))
 
                 If .Execute() Then
                     Return True
@@ -102,9 +102,9 @@ Public Class TTarjetaRango
             With cmd
                 .Table = "Tarjeta_Rango"
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Tarjeta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Tarjeta_Id))
-                .Where(New TField("Rango_Inicial"), OperadoresFiltros._Igual, New TValue(_Cols.Rango_Inicial))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Id))
+                .Where(New TField("Rango_Inicial"), OperadoresFiltros.Igual, New TValue(_Cols.Rango_Inicial))
 
                 If .Execute Then
                     ' Logs only when a row was actually deleted. Deleting a range that is not
@@ -148,9 +148,9 @@ Public Class TTarjetaRango
 
                 .From(New TFrom("Tarjeta_Rango", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Tarjeta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Tarjeta_Id))
-                .Where(New TField("Rango_Inicial"), OperadoresFiltros._Igual, New TValue(_Cols.Rango_Inicial))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta_Id))
+                .Where(New TField("Rango_Inicial"), OperadoresFiltros.Igual, New TValue(_Cols.Rango_Inicial))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -191,8 +191,8 @@ Public Class TTarjetaRango
 
                 .From(New TFrom("Tarjeta_Rango", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-                .Where(New TField("Tarjeta_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)
@@ -227,8 +227,8 @@ Public Class TTarjetaRango
 
                 .From(New TFrom("Tarjeta_Rango", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-                .Where(New TField("Tarjeta_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
                 If .Open Then
                     lstCols = (From DtRw In .Data.Rows Select New TRegTarjetaRango With {
@@ -259,12 +259,12 @@ Public Class TTarjetaRango
 
                 .From(New TFrom("Tarjeta_Rango", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
                 Select Case Param.TipoFiltro
                     Case TParam.Tarj_Id
-                        .Where(New TField("Rango_Inicial"), OperadoresFiltros._MenoriGual, New TValue(Param.Id))
-                        .Where(New TField("Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Param.Id))
+                        .Where(New TField("Rango_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Param.Id))
+                        .Where(New TField("Rango_Final"), OperadoresFiltros.MayorOIgual, New TValue(Param.Id))
                 End Select
 
                 If .Open Then
@@ -300,10 +300,10 @@ Public Class TTarjetaRango
         With cmd
             .Selected(New TValue(1, "Valor"))
             .From(New TFrom("Tarjeta_Rango", "A", True))
-            .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' First check: stored ranges that share at least one number with the new range.
-            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros._MenoriGual, New TValue(Me._Cols.Rango_Final))
-            .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
+            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Me._Cols.Rango_Final))
+            .Where(New TField("A", "Rango_Final"), OperadoresFiltros.MayorOIgual, New TValue(Me._Cols.Rango_Inicial))
             If .Open Then
                 If .RowCount > 0 Then
                     Return False
@@ -313,9 +313,9 @@ Public Class TTarjetaRango
                     .Clear()
                     .Selected(New TValue(1, "Valor"))
                     .From(New TFrom("Tarjeta_Rango", "A", True))
-                    .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                    .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
-                    .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MenoriGual, New TValue(Me._Cols.Rango_Final))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("A", "Rango_Final"), OperadoresFiltros.MayorOIgual, New TValue(Me._Cols.Rango_Inicial))
+                    .Where(New TField("A", "Rango_Final"), OperadoresFiltros.MenorOIgual, New TValue(Me._Cols.Rango_Final))
                     If .Open Then
                         If .RowCount > 0 Then
                             Return False
@@ -335,9 +335,9 @@ Public Class TTarjetaRango
         With cmd
             .Selected(New TValue(1, "Valor"))
             .From(New TFrom("Tarjeta_Rango", "A", True))
-            .Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros._MenoriGual, New TValue(Me._Cols.Rango_Final))
-            .Where(New TField("A", "Rango_Final"), OperadoresFiltros._MayorIgual, New TValue(Me._Cols.Rango_Inicial))
+            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("A", "Rango_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Me._Cols.Rango_Final))
+            .Where(New TField("A", "Rango_Final"), OperadoresFiltros.MayorOIgual, New TValue(Me._Cols.Rango_Inicial))
             If .Open Then
                 Return .RowCount <= 1
             Else

@@ -252,7 +252,7 @@ Public Class TTemporada : Inherits TManagerTable
             Dim lsel As New TCase(New TIsNull(New TField("B", "Emp_Id"), New TValue(0)), New TValue(True), "Activo")
             lsel.AddWhen(New TValue(0), New TValue(False))
 
-            Dim lFromTemporadaXArticulo As New TJoin(TTipoJoin.Left_Join, "Articulo_x_Temporada", "B", True)
+            Dim lFromTemporadaXArticulo As New TJoin(TTipoJoin.Left, "Articulo_x_Temporada", "B", True)
             lFromTemporadaXArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             lFromTemporadaXArticulo.Where(New TField("B", "Temporada_Id"), OperadoresFiltros.Igual, New TField("A", "Temporada_Id"))
             ' The article filter sits in the join condition rather than the WHERE, so every
@@ -269,7 +269,7 @@ Public Class TTemporada : Inherits TManagerTable
 
             lsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Season id 0 is never listed here.
-            lsql.Where(New TField("A", "Temporada_Id"), OperadoresFiltros.Diferente_a, New TValue(0))
+            lsql.Where(New TField("A", "Temporada_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             If Param.TipoFiltro = TParam.Id Then
                 lsql.Where(New TField("A", "Temporada_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))

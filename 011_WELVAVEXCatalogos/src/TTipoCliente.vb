@@ -193,9 +193,9 @@ Public Class TTipoCliente
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("Tipo_Id"), , New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("Tipo_Nombre"), OperadoresFiltros.Facil, New TConjunto(Param.Nombre))
+                    .Where(New TField("Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
-                .OrdenBy(New TField("A", "Tipo_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Tipo_Nombre"), TipoOrden.Ascendente)
                 If .Open Then
                     ' An empty result is not a failure: List still returns True and only _Eof
                     ' tells the caller there are no rows.
@@ -233,9 +233,9 @@ Public Class TTipoCliente
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("Tipo_Id"), , New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("Tipo_Nombre"), OperadoresFiltros.Facil, New TConjunto(Param.Nombre))
+                    .Where(New TField("Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
-                .OrdenBy(New TField("A", "Tipo_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Tipo_Nombre"), TipoOrden.Ascendente)
                 If .Open Then
                     ' Only Tipo_Id and Nombre are filled; every other field of each item keeps its
                     ' default value.

@@ -156,7 +156,7 @@ Public Class TTipoForma_Pago
             ' Only DiferentesDe adds a filter, excluding that name; every other filter type lists
             ' all rows.
             If Param.TipoFiltro = TParam.DiferentesDe Then
-                Sql.Where(New TField("A", "Tipo_Nombre"), OperadoresFiltros.Distinto, New TValue(Param.Nombre))
+                Sql.Where(New TField("A", "Tipo_Nombre"), OperadoresFiltros.Diferente, New TValue(Param.Nombre))
             End If
             If Sql.Open() Then
                 ' An empty result still returns True; callers tell it apart through Eof.

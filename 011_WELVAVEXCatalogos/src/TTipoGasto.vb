@@ -140,7 +140,7 @@ Public Class TTipoGasto
             _sql.Where(New TField("Emp_id"), , New TValue(Param.Empresa))
             ' With any other filter type, every type of the company is returned.
             If Param.TipoFiltro = TParam.Nombre Then
-                _sql.Where(New TField("A", "TipoGasto_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                _sql.Where(New TField("A", "TipoGasto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 _sql.Where(New TField("A", "TipoGasto_Id"), , New TValue(Param.Id))
             End If
@@ -184,7 +184,7 @@ Public Class TTipoGasto
             _sql.From(New TFrom("Tipo_Gasto", "A"))
             _sql.Where(New TField("Emp_id"), , New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                _sql.Where(New TField("A", "TipoGasto_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                _sql.Where(New TField("A", "TipoGasto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 _sql.Where(New TField("A", "TipoGasto_Id"), , New TValue(Param.Id))
             End If

@@ -193,7 +193,7 @@ Public Class TTipoKiosco
             ' Any other TipoFiltro adds no extra condition.
             Select Case Param.TipoFiltro
                 Case TParam.Nombre
-                    Sql.Where(New TField("A", "Kiosco_Tipo_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                    Sql.Where(New TField("A", "Kiosco_Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Case TParam.Id
                     Sql.Where(New TField("A", "Kiosco_Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End Select

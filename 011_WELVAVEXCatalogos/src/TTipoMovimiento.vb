@@ -415,7 +415,7 @@ Public Class TTipoMovimiento : Inherits TManagerTable
     Public Function List_TipoxBodega(ByVal Param As ParamFilter) As Boolean
         Try
 
-            Dim jExis As New TJoin(TTipoJoin.LEFTOUTER, "Tipo_Mov_Sucursal_Bodega", "B", True)
+            Dim jExis As New TJoin(TTipoJoin.Left, "Tipo_Mov_Sucursal_Bodega", "B", True)
             With jExis
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Igual, New TField("A", "Tipo_Id"))
@@ -486,7 +486,7 @@ Public Class TTipoMovimiento : Inherits TManagerTable
             '-----------------------------------------
             qDatos.From(New TFrom("Tipo_Mov_Inventario", "A", True))
             qDatos.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            qDatos.Where(New TField("Tipo_Tipo_Movimiento"), OperadoresFiltros.N_Igual, New TValue(Tipo_Mov_Clasificacion.Traslado))
+            qDatos.Where(New TField("Tipo_Tipo_Movimiento"), OperadoresFiltros.Diferente, New TValue(Tipo_Mov_Clasificacion.Traslado))
             qDatos.OrdenBy(New TField("Tipo_Nombre"), TipoOrden.Ascendente)
 
             If qDatos.Open Then

@@ -313,10 +313,10 @@ Public Class TTipoMovimientoSucursalBodega
 
             ' An empty Param.Nombre adds no name filter, so all warehouses pass.
             If Param.Nombre <> "" Then
-                Sel.Where(New TField("K", "Bodega_Nombre"), OperadoresFiltros.Comoo, New TConjunto(Param.Nombre))
+                Sel.Where(New TField("K", "Bodega_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Param.Id <> 0 Then
-                Sel.Where(New TField("K", "Bodega_Id"), OperadoresFiltros.Comoo, New TConjunto(CStr(Param.Id)))
+                Sel.Where(New TField("K", "Bodega_Id"), OperadoresFiltros.Parecido, New TConjunto(CStr(Param.Id)))
             End If
             ' Applies the not-null test to the link table's Emp_Id under alias J.
             Sel.Where(New TField("J", "Emp_Id"), OperadoresFiltros.No_Es_Nulo, New TValue("NULL"))

@@ -159,9 +159,9 @@ Public Class TTipoSucursal
             If Param.TipoFiltro = TParam.ID Then
                 Lst.Where(New TField("A", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Lst.Where(New TField("A", "TipoSucursal_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                Lst.Where(New TField("A", "TipoSucursal_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
-            Lst.OrdenBy(New TField("A", "TipoSucursal_Nombre"), TipoOrden.ASC)
+            Lst.OrdenBy(New TField("A", "TipoSucursal_Nombre"), TipoOrden.Ascendente)
             If Lst.Open Then
                 ' An empty result still returns True. Callers tell "no rows" apart from failure
                 ' through _Eof.
@@ -194,9 +194,9 @@ Public Class TTipoSucursal
             If Param.TipoFiltro = TParam.ID Then
                 List.Where(New TField("A", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                List.Where(New TField("A", "TipoSucursal_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                List.Where(New TField("A", "TipoSucursal_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
-            List.OrdenBy(New TField("A", "TipoSucursal_Nombre"), TipoOrden.ASC)
+            List.OrdenBy(New TField("A", "TipoSucursal_Nombre"), TipoOrden.Ascendente)
             If List.Open Then
                 ' Rows are read through the aliases "Id" and "Nombre" set above. Emp_Id is not
                 ' copied into the records.

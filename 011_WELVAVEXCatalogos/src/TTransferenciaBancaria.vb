@@ -252,12 +252,12 @@ Public Class TTransferenciaBancaria
     ''' </summary>
     Public Overrides Function List(Param As ParamFilter) As Boolean
         Try
-            Dim FromBco As New TJoin(TTipoJoin.InnerJoin, "Banco_Cuenta_Deposito", "B")
+            Dim FromBco As New TJoin(TTipoJoin.Inner, "Banco_Cuenta_Deposito", "B")
             FromBco.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             FromBco.Where(New TField("A", "Banco_id"), OperadoresFiltros.Igual, New TField("B", "Banco_id"))
             FromBco.Where(New TField("A", "Cuenta_Id"), OperadoresFiltros.Igual, New TField("B", "Cuenta_Id"))
 
-            Dim FromB As New TJoin(TTipoJoin.InnerJoin, "Banco", "C")
+            Dim FromB As New TJoin(TTipoJoin.Inner, "Banco", "C")
             FromB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             FromB.Where(New TField("B", "Banco_id"), OperadoresFiltros.Igual, New TField("C", "Banco_id"))
 
@@ -286,8 +286,8 @@ Public Class TTransferenciaBancaria
             End If
             ' Both date bounds are inclusive. As in Lista, one day is added to the end so the
             ' whole last day is included.
-            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MayorIgualQue, New TValue(Param.FechaDesde))
-            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorIgualQue, New TValue(Param.FechaHasta.AddDays(1)))
+            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta.AddDays(1)))
             If SQL.Open Then
                 _Eof = SQL.RowCount <= 0
                 Clear()
@@ -316,12 +316,12 @@ Public Class TTransferenciaBancaria
         Try
             Dim SQLResult As New List(Of TRegTransferenciaBancaria)
 
-            Dim FromBco As New TJoin(TTipoJoin.InnerJoin, "Banco_Cuenta_Deposito", "B")
+            Dim FromBco As New TJoin(TTipoJoin.Inner, "Banco_Cuenta_Deposito", "B")
             FromBco.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             FromBco.Where(New TField("A", "Banco_id"), OperadoresFiltros.Igual, New TField("B", "Banco_id"))
             FromBco.Where(New TField("A", "Cuenta_Id"), OperadoresFiltros.Igual, New TField("B", "Cuenta_Id"))
 
-            Dim FromB As New TJoin(TTipoJoin.InnerJoin, "Banco", "C")
+            Dim FromB As New TJoin(TTipoJoin.Inner, "Banco", "C")
             FromB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             FromB.Where(New TField("B", "Banco_id"), OperadoresFiltros.Igual, New TField("C", "Banco_id"))
 
@@ -351,11 +351,11 @@ Public Class TTransferenciaBancaria
             If Param.Banco <> 0 Then
                 SQL.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Igual, New TValue(Param.Banco))
             End If
-            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MayorIgualQue, New TValue(Param.FechaDesde))
+            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             ' One day is added to the end so the whole last day is included. For example, with
             ' FechaHasta at midnight, the bound becomes midnight of the next day, and a transfer
             ' at 15:30 on the end day is listed.
-            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorIgualQue, New TValue(Param.FechaHasta.AddDays(1)))
+            SQL.Where(New TField("A", "Transferencia_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta.AddDays(1)))
 
             If SQL.Open Then
 
@@ -397,24 +397,24 @@ Public Class TTransferenciaBancaria
         Try
             Dim SQLResult As New List(Of TRegTransferenciaBancaria)
 
-            Dim FromBco As New TJoin(TTipoJoin.InnerJoin, "Banco_Cuenta_Deposito", "B")
+            Dim FromBco As New TJoin(TTipoJoin.Inner, "Banco_Cuenta_Deposito", "B")
             FromBco.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             FromBco.Where(New TField("A", "Banco_id"), OperadoresFiltros.Igual, New TField("B", "Banco_id"))
             FromBco.Where(New TField("A", "Cuenta_Id"), OperadoresFiltros.Igual, New TField("B", "Cuenta_Id"))
 
-            Dim FromB As New TJoin(TTipoJoin.InnerJoin, "Banco", "C")
+            Dim FromB As New TJoin(TTipoJoin.Inner, "Banco", "C")
             FromB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             FromB.Where(New TField("B", "Banco_id"), OperadoresFiltros.Igual, New TField("C", "Banco_id"))
 
             ' The user joins are left joins, so a transfer with no user recorded for a step still
             ' returns a row, with a NULL or empty name for that step.
-            Dim FromU As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "D")
+            Dim FromU As New TJoin(TTipoJoin.Left, "Seg_Usuario", "D")
             FromU.Where(New TField("A", "Usuario_Id_Aplica"), OperadoresFiltros.Igual, New TField("D", "Usuario_Id"))
 
-            Dim FromUF As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "E")
+            Dim FromUF As New TJoin(TTipoJoin.Left, "Seg_Usuario", "E")
             FromUF.Where(New TField("A", "Usuario_Id_Factura"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
 
-            Dim FromUR As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "F")
+            Dim FromUR As New TJoin(TTipoJoin.Left, "Seg_Usuario", "F")
             FromUR.Where(New TField("A", "Usuario_Id_Rechaza"), OperadoresFiltros.Igual, New TField("F", "Usuario_Id"))
 
             Dim SQL As New TQuery(_Transaccion.Conexion)

@@ -151,7 +151,7 @@ Public Class TTransporte
                 Sql.Where(New TField("A", "Transporte_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.Ascendente)
 
             If Sql.Open() Then
                 ' Returns True even when nothing matched, so callers must test Eof rather than the
@@ -194,7 +194,7 @@ Public Class TTransporte
                 Sql.Where(New TField("A", "Transporte_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Transporte_Nombre"), TipoOrden.Ascendente)
 
             If Sql.Open() Then
 

@@ -215,7 +215,7 @@ Public Class TUnidad
             If Param.TipoFiltro = TParam.Id Then
                 _Query.Where(New AccesoDatos.TField("A", "Unidad_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _Query.Where(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.OperadoresFiltros.Like, New AccesoDatos.TConjunto(Param.Nombre))
+                _Query.Where(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             _Query.OrdenBy(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.TipoOrden.Ascendente)
@@ -279,7 +279,7 @@ Public Class TUnidad
             If Param.TipoFiltro = TParam.Id Then
                 _Query.Where(New AccesoDatos.TField("A", "Unidad_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _Query.Where(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.OperadoresFiltros.Like, New AccesoDatos.TConjunto(Param.Nombre))
+                _Query.Where(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             End If
 
             _Query.OrdenBy(New AccesoDatos.TField("A", "Unidad_Nombre"), AccesoDatos.TipoOrden.Ascendente)
@@ -543,7 +543,7 @@ Public Class TUnidad
             _QUpdate.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Me._Cols.Emp_Id))
             _QUpdate.Where(New AccesoDatos.TField("Unidad_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Me._Cols.Tipo))
             ' Excluding the saved unit is what lets it keep the flag it was just given.
-            _QUpdate.Where(New AccesoDatos.TField("Unidad_Id"), AccesoDatos.OperadoresFiltros.Distinto, New AccesoDatos.TValue(Me._Cols.Unidad_Id))
+            _QUpdate.Where(New AccesoDatos.TField("Unidad_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(Me._Cols.Unidad_Id))
 
             If _QUpdate.Execute Then
                 Return True

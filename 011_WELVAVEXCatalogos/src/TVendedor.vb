@@ -377,7 +377,7 @@ Public Class TVendedor
         Try
             ' This is a left join, so a salesperson whose chain is missing still appears, with
             ' "Sin Definir" as the chain name.
-            Dim FromCadena As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
             FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
@@ -390,10 +390,10 @@ Public Class TVendedor
             ' Nombre filters by name. Cadena filters by chain and name together. Id matches
             ' exactly. Any other filter type lists every salesperson of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
                 Tabla.Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
             End If
@@ -426,7 +426,7 @@ Public Class TVendedor
     Public Function Lista(Param As ParamFilter) As List(Of TRegVendedor)
         Try
             Dim ListaNew As New List(Of TRegVendedor)
-            Dim FromCadena As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
             FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
@@ -438,10 +438,10 @@ Public Class TVendedor
             Tabla.From(FromCadena)
             Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
                 Tabla.Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
             End If
@@ -471,7 +471,7 @@ Public Class TVendedor
     ''' </summary>
     Public Function Lista_x_Cadenas(ByVal Param As ParamFilter) As Boolean
         Try
-            Dim FromCadena As New TJoin(TTipoJoin.Izquierdo, "Cadena", "B", True)
+            Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
             FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
             FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
@@ -482,7 +482,7 @@ Public Class TVendedor
             Tabla.From(New TFrom("Vendedor", "A", True))
             Tabla.From(FromCadena)
             Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-            Tabla.Where(New TField("A", "Cadena_ID"), Comparador.In, New TConjunto(Param.Cadenas))
+            Tabla.Where(New TField("A", "Cadena_ID"), Comparador.En, New TConjunto(Param.Cadenas))
             Tabla.OrdenBy("B", "Cadena_Nombre", TipoOrden.Ascendente)
             Tabla.OrdenBy("A", "Vendedor_Nombre_Completo", TipoOrden.Ascendente)
           
@@ -525,7 +525,7 @@ Public Class TVendedor
             ' Only Nombre and Id are handled here. A Cadena filter type narrows the list only
             ' through Param.Cadena above.
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
             End If
@@ -570,7 +570,7 @@ Public Class TVendedor
                     .Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
                 End If
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
                 End If
@@ -611,7 +611,7 @@ Public Class TVendedor
             Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TField("VS", "Emp_Id"))
             Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TField("VS", "Vendedor_Id"))
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("V", "Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("V", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Cadenas Then
@@ -689,7 +689,7 @@ Public Class TVendedor
             ' The id, converted to varchar, is joined to the full name, so one search text can
             ' match either part. For example, id 30000025 with name ANA is searched as
             ' "30000025ANA". The expression is passed as raw T-SQL, in place of a field name.
-            Tabla.Where(New TField("convert(varchar,V.Vendedor_Id) + V.Vendedor_Nombre_Completo"), Comparador.Semejante, New TConjunto(Param.Nombre))
+            Tabla.Where(New TField("convert(varchar,V.Vendedor_Id) + V.Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
 
             If Param.TipoFiltro = TParam.Activo Then
                 Tabla.Where(New TField("V", "Vendedor_Activo"), Comparador.Igual, New TValue(Param.Activo))

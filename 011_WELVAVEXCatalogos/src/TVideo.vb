@@ -179,7 +179,7 @@ Public Class TVideo
             Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Cmd.Where(New TField("A", "Video_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Cmd.Where(New TField("A", "Video_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Cmd.Where(New TField("A", "Video_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -219,7 +219,7 @@ Public Class TVideo
             Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Cmd.Where(New TField("A", "Video_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                Cmd.Where(New TField("A", "Video_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Cmd.Where(New TField("A", "Video_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -269,15 +269,15 @@ Public Class TVideo
             ' candidates.
             Cmd.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpID))
             Cmd.Where(New TField("A", "Video_Activo"), OperadoresFiltros.Igual, New TValue(1))
-            Cmd.Where(New TField("A", "Video_Archivo"), OperadoresFiltros.Distinto, New TValue(""))
+            Cmd.Where(New TField("A", "Video_Archivo"), OperadoresFiltros.Diferente, New TValue(""))
 
             Cmd.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Cmd.Where(New TField("B", "Video_Id"), OperadoresFiltros.Igual, New TField("A", "Video_Id"))
             Cmd.Where(New TField("B", _dia), OperadoresFiltros.Igual, New TValue(1))
-            Cmd.Where(New TField("B", "Video_Fecha_Inicio"), OperadoresFiltros.Menor_Que_Igual, New TValue(vFecha))
-            Cmd.Where(New TField("B", "Video_Fecha_Final"), OperadoresFiltros.Mayor_Que_Igual, New TValue(vFecha))
-            Cmd.Where(New TField("B", "Video_Hora_Inicio"), OperadoresFiltros.Menor_Que_Igual, New TValue(vHora))
-            Cmd.Where(New TField("B", "Video_Hora_Final"), OperadoresFiltros.Mayor_Que_Igual, New TValue(vHora))
+            Cmd.Where(New TField("B", "Video_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(vFecha))
+            Cmd.Where(New TField("B", "Video_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(vFecha))
+            Cmd.Where(New TField("B", "Video_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(vHora))
+            Cmd.Where(New TField("B", "Video_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(vHora))
 
             Cmd.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Cmd.Where(New TField("C", "Programa_Id"), OperadoresFiltros.Igual, New TField("B", "Programa_Id"))

@@ -207,7 +207,7 @@ Public Class TVideoFS
             ' With any other TipoFiltro, the list is filtered by company only.
             If Param.TipoFiltro = TParam.Nombre Then
                 ' A name filter matches with Como against the given text, not by exact equality.
-                lQuery.Where(New TField("A", "Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                lQuery.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 lQuery.Where(New TField("A", "Video_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

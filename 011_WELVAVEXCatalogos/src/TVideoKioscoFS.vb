@@ -60,7 +60,7 @@ Public Class TVideoKioscoFS
             oData.Selected(New TField("A", "Video_Nombre"))
             oData.From(New TFrom("Kiosco_Video_FS", "A", True))
             ' The filter is on Consecutivo alone, with no Kiosco_Id condition.
-            oData.Where(New TField("A", "Consecutivo"), OperadoresFiltros.EqualTo, New TValue(_Cols.Consecutivo))
+            oData.Where(New TField("A", "Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.Consecutivo))
             ' If Open fails, the method returns False and _Cols keeps whatever it held
             ' before.
             If oData.Open Then
@@ -100,7 +100,7 @@ Public Class TVideoKioscoFS
             oSql.Table = "Kiosco_Video_FS"
             ' Matches Consecutivo only, so every row with this number is deleted, whatever its
             ' Kiosco_Id.
-            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.EqualTo, New TValue(_Cols.Consecutivo))
+            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.Consecutivo))
             If oSql.Execute Then
                 _Transaccion.Commit()
                 Return True
@@ -127,8 +127,8 @@ Public Class TVideoKioscoFS
             Dim oData As New TQuery(_Transaccion.Conexion)
             ' With an inner join, videos whose Kiosco_Id has no Kiosco row are left out of the
             ' list.
-            Dim oJoinKiosco As New TJoin(TTipoJoin.InnerJoin, "Kiosco", "K", True)
-            oJoinKiosco.Where(New TField("K", "Kiosco_Id"), OperadoresFiltros.EqualTo, New TField("A", "Kiosco_Id"))
+            Dim oJoinKiosco As New TJoin(TTipoJoin.Inner, "Kiosco", "K", True)
+            oJoinKiosco.Where(New TField("K", "Kiosco_Id"), OperadoresFiltros.Igual, New TField("A", "Kiosco_Id"))
             Dim oLista As New List(Of TRegKioscoVideoFS)
             oData.Selected(New TField("A", "Id"))
             oData.Selected(New TField("A", "Consecutivo"))
@@ -137,7 +137,7 @@ Public Class TVideoKioscoFS
             oData.Selected(New TField("A", "Video_Nombre"))
             oData.From(New TFrom("Kiosco_Video_FS", "A", True))
             oData.From(oJoinKiosco)
-            oData.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.ASC)
+            oData.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Ascendente)
             If oData.Open Then
                 oLista = (From A In oData.Data.Rows Select New TRegKioscoVideoFS With {
                     .Consecutivo = A("Consecutivo"),
@@ -241,7 +241,7 @@ Public Class TVideoKioscoFS
         Dim Z As New TQuery(_Transaccion.Conexion)
         Z.Selected(New TMax(New TField("A", "Consecutivo"), "Maximo"))
         Z.From(New TFrom("Kiosco_Video_FS", "A", True))
-        Z.Where(New TField("Kiosco_Id"), OperadoresFiltros.EqualTo, New TValue(_Cols.Kiosco_Id))
+        Z.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Kiosco_Id))
         If Z.Open Then
             If IsDBNull(Z.Data.Rows(0).Item("Maximo")) Then
                 Return 1
@@ -260,8 +260,8 @@ Public Class TVideoKioscoFS
         Try
             Dim oSql As New TDelete(_Transaccion.Conexion)
             oSql.Table = "Kiosco_Video_FS"
-            oSql.Where(New TField("Kiosco_Id"), OperadoresFiltros.EqualTo, New TValue(pKiosco_Id))
-            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.EqualTo, New TValue(pConsecutivo))
+            oSql.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(pKiosco_Id))
+            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.Igual, New TValue(pConsecutivo))
             If Not oSql.Execute Then
                 Throw New Exception(oSql.MSG_Error)
             End If
@@ -282,9 +282,9 @@ Public Class TVideoKioscoFS
             oSql = New TQuery(_Transaccion.Conexion)
             oSql.Selected(New TField("A", "Consecutivo", "Consecutivo"))
             oSql.From(New TFrom("Kiosco_Video_FS", "A", True))
-            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.NotEqualTo, New TValue(pConsecutivo))
-            oSql.Where(New TField("Kiosco_Id"), OperadoresFiltros.EqualTo, New TValue(pKiosco_Id))
-            oSql.Where(New TField("Video_Nombre"), OperadoresFiltros.EqualTo, New TValue(pNombre))
+            oSql.Where(New TField("Consecutivo"), OperadoresFiltros.Diferente, New TValue(pConsecutivo))
+            oSql.Where(New TField("Kiosco_Id"), OperadoresFiltros.Igual, New TValue(pKiosco_Id))
+            oSql.Where(New TField("Video_Nombre"), OperadoresFiltros.Igual, New TValue(pNombre))
             If oSql.Open Then
                 vExist = (oSql.Data.Rows.Count > 0)
             Else

@@ -230,14 +230,14 @@ Public Class TVideoPrograma
             str.Selected(New TField("B", "Video_Nombre", "[Nombre Video]"))
             ' Dates and hours come back as formatted strings with bracketed column captions.
             ' The grid is for display, not for reading back into a record.
-            str.Selected(New TDateTOString(New TField("A", "Video_Fecha_Inicio"), FormatoFechas.FechaHora, "[Fecha Inicial]"))
-            str.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.Hora, "[Hora Inicial]"))
-            str.Selected(New TDateTOString(New TField("A", "Video_Fecha_Final"), FormatoFechas.FechaHora, "[Fecha Final]"))
-            str.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.Hora, "[Hora Final]"))
+            str.Selected(New TDateTOString(New TField("A", "Video_Fecha_Inicio"), FormatoFechas.YYYYMMddHHmmss, "[Fecha Inicial]"))
+            str.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.HHmmss, "[Hora Inicial]"))
+            str.Selected(New TDateTOString(New TField("A", "Video_Fecha_Final"), FormatoFechas.YYYYMMddHHmmss, "[Fecha Final]"))
+            str.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.HHmmss, "[Hora Final]"))
             str.From(New TFrom("Video_Programa", "A", True))
             str.From(New TFrom("Video", "B", True))
             str.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Comienza_con, Nothing)
+            str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Parecido, Nothing)
             ' Video_Id > 0 together with the join on B drops programs that have no video or
             ' whose video is missing for this company.
             str.Where(New TField("A", "Video_Id"), OperadoresFiltros.Mayor, New TValue(0))
@@ -247,7 +247,7 @@ Public Class TVideoPrograma
             If Param.TipoFiltro = TParam.Id Then
                 str.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If str.Open Then
@@ -292,7 +292,7 @@ Public Class TVideoPrograma
             str.From(New TFrom("Video_Programa", "A", True))
             str.From(New TFrom("Video", "B", True))
             str.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Comienza_con, Nothing)
+            str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Parecido, Nothing)
             str.Where(New TField("A", "Video_Id"), OperadoresFiltros.Mayor, New TValue(0))
             str.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             str.Where(New TField("B", "Video_Id"), OperadoresFiltros.Igual, New TField("A", "Video_Id"))
@@ -300,7 +300,7 @@ Public Class TVideoPrograma
             If Param.TipoFiltro = TParam.Id Then
                 str.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                str.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If str.Open Then
@@ -379,12 +379,12 @@ Public Class TVideoPrograma
                 ' Excluding the record's own Programa_Id stops Modify from finding a conflict
                 ' with the row it is about to overwrite.
                 .Where(New TField("A", "Programa_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Programa_Id))
-                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing),
-                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing), True)
-                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing),
-                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
-                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing),
-                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
+                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing),
+                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing), True)
+                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing),
+                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
+                .WhereOR(New TWhere(New TField("A", "Video_Fecha_Inicio"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Inicio)), Nothing),
+                         New TWhere(New TField("A", "Video_Fecha_Final"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(_Cols.Fecha_Final)), Nothing), False)
             End With
             If str.Open Then
                 If str.RowCount > 0 Then
@@ -405,8 +405,8 @@ Public Class TVideoPrograma
                             ' Standard interval overlap test: existing start <= new end and
                             ' existing end >= new start. Equal bounds count as a conflict, so
                             ' an existing 08:00–10:00 blocks a new 10:00–12:00.
-                            .Where(New TField("A", "Video_Hora_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Rutinas.GetTime(_Cols.Hora_Final)))
-                            .Where(New TField("A", "Video_Hora_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Rutinas.GetTime(_Cols.Hora_Inicio)))
+                            .Where(New TField("A", "Video_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(_Cols.Hora_Final)))
+                            .Where(New TField("A", "Video_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(_Cols.Hora_Inicio)))
                         End With
 
                         If str2.Open Then

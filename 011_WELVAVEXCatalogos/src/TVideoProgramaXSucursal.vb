@@ -211,9 +211,9 @@ Public Class TVideoProgramaXSucursal
             ' Dates come back as yyyyMMdd text and hours as HHmm text. For example, 9:05 becomes
             ' "0905".
             mList.Selected(New TDateTOString(New TField("A", "Video_Fecha_Inicio"), FormatoFechas.yyyyMMdd, "[Fecha Inicial]"))
-            mList.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.HHmm, "[Hora Inicial]"))
+            mList.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.HHmmss, "[Hora Inicial]"))
             mList.Selected(New TDateTOString(New TField("A", "Video_Fecha_Final"), FormatoFechas.yyyyMMdd, "[Fecha Final]"))
-            mList.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.HHmm, "[Hora Final]"))
+            mList.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.HHmmss, "[Hora Final]"))
             ' Detalle de filtro
             mList.From(New TFrom("Video_Programa", "A", True))
             mList.From(New TFrom("Video", "B", True))
@@ -233,7 +233,7 @@ Public Class TVideoProgramaXSucursal
             If Param.TipoFiltro = TParam.Codigo Then
                 mList.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                mList.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                mList.Where(New TField("A", "Programa_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If mList.Open Then

@@ -203,10 +203,10 @@ Public Class TVideoXSucursal
             MyQuery.Selected(New TField("B", "Video_Nombre", "Nombre"))
             ' Dates and hours come back as formatted strings under bracketed aliases, not as date
             ' values.
-            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Fecha_Inicio"), FormatoFechas.formato6, "[Fecha Inicial]"))
-            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.formato2, "[Hora Inicial]"))
-            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Fecha_Final"), FormatoFechas.formato6, "[Fecha Final]"))
-            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.formato2, "[Hora Final]"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Fecha_Inicio"), FormatoFechas.ddMMYYYY, "[Fecha Inicial]"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Hora_Inicio"), FormatoFechas.HHmmss, "[Hora Inicial]"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Fecha_Final"), FormatoFechas.ddMMYYYY, "[Fecha Final]"))
+            MyQuery.Selected(New TDateTOString(New TField("A", "Video_Hora_Final"), FormatoFechas.HHmmss, "[Hora Final]"))
 
             MyQuery.From(New TFrom("Video_x_Sucursal", "A", True))
             MyQuery.From(New TFrom("Video", "B", True))
@@ -223,7 +223,7 @@ Public Class TVideoXSucursal
             If Param.TipoFiltro = TParam.Id Then
                 MyQuery.Where(New TField("A", "Video_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.name Then
-                MyQuery.Where(New TField("B", "Video_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                MyQuery.Where(New TField("B", "Video_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
 

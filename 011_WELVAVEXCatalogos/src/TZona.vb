@@ -177,7 +177,7 @@ Public Class TZona
                 New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Descripcion Then
                 Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Zona_Nombre"),
-                    WELVAVEX.AccesoDatos.OperadoresFiltros.Cualquiera,
+                    WELVAVEX.AccesoDatos.OperadoresFiltros.En,
                     New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.ClaveInt Then
                 Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Zona_Id"),
@@ -228,7 +228,7 @@ Public Class TZona
                 New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Descripcion Then
                 Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Zona_Nombre"),
-                    WELVAVEX.AccesoDatos.OperadoresFiltros.Cualquiera,
+                    WELVAVEX.AccesoDatos.OperadoresFiltros.En,
                     New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.ClaveInt Then
                 Query.Where(New WELVAVEX.AccesoDatos.TField("A", "Zona_Id"),

@@ -45,7 +45,7 @@ Public Class TZonaDash
             Dim _Tabla As New TQuery(_Transaccion.Conexion)
             ' A left join keeps zones that have no branch. Distinct then turns the one row per
             ' branch back into one row per zone, since no branch columns are selected.
-            Dim _Join As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B", True)
+            Dim _Join As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
             ' The join is on zone id only, not on company.
             _Join.Where(New TField("A", "zona_Id"), OperadoresFiltros.Igual, New TField("B", "zona_Id"))
             _Tabla.Distinct = True

@@ -246,17 +246,17 @@ Public Class TColaEnviaCorreo
         Try
             ' Left joins keep queue entries whose box, branch or document type has no matching
             ' row; their labels then come back empty.
-            Dim JCaja As New TJoin(TTipoJoin.LEFT_JOIN, "Caja", "C", True)
+            Dim JCaja As New TJoin(TTipoJoin.Left, "Caja", "C", True)
             JCaja.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JCaja.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             JCaja.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
-            Dim JSucursal As New TJoin(TTipoJoin.LEFT_JOIN, "Sucursal", "S", True)
+            Dim JSucursal As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             JSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             JSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
 
-            Dim JTipoDoc As New TJoin(TTipoJoin.LEFT_JOIN, "Tipo_Documento", "TC", True)
+            Dim JTipoDoc As New TJoin(TTipoJoin.Left, "Tipo_Documento", "TC", True)
             JTipoDoc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("TC", "Emp_Id"))
             JTipoDoc.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TC", "Tipo_Id"))
 
@@ -297,13 +297,13 @@ Public Class TColaEnviaCorreo
             If Param.Sucursal <> -99 Then Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             If Param.TipoDoc > 0 Then Query.Where(New TField("A", "FacturaTipo_id"), OperadoresFiltros.Igual, New TValue(Param.TipoDoc))
 
-            Query.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.IsEqualorSup, New TValue(Param.FechaDesde))
+            Query.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             ' The upper bound is the day after FechaHasta with a strict less-than, so every entry
             ' on FechaHasta itself is included; e.g. FechaHasta 10 March gives Cola_Fecha before
             ' 11 March.
             Query.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
 
-            Query.OrdenBy("A", "Cola_Fecha", TipoOrden.Asc)
+            Query.OrdenBy("A", "Cola_Fecha", TipoOrden.Ascendente)
 
             If Query.Open Then
                 ' The result replaces the loaded data; Col is not filled, so callers read the

@@ -167,7 +167,7 @@ Public Class TPais
             ' With Cadena the name is matched with LIKE, and with Numero the number must match
             ' exactly. Any other filter type lists every country of the company.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Cadena Then
-                Sql.Where(New TField("A", "Pais_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Pais_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Numero Then
                 Sql.Where(New TField("A", "Pais_Id"), , New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If
@@ -212,7 +212,7 @@ Public Class TPais
             Sql.Where(New TField("Emp_Id"), , New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Cadena Then
-                Sql.Where(New TField("A", "Pais_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Pais_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Numero Then
                 Sql.Where(New TField("A", "Pais_Id"), , New WELVAVEX.AccesoDatos.TValue(Param.Id))
             End If

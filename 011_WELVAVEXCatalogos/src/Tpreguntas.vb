@@ -221,7 +221,7 @@ Public Class TPreguntas
             If Param.TipoFiltro = AccesoTablas.TParam.Key Then
                 Consult.Where(New TField("A", "Pregunta_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.Nombre Then
-                Consult.Where(New TField("A", "Pregunta_Descripcion"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                Consult.Where(New TField("A", "Pregunta_Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Consult.OrdenBy(New TField("A", "Pregunta_id"), TipoOrden.Ascendente)
             If Consult.Open Then
@@ -269,8 +269,8 @@ Public Class TPreguntas
             ' Both ends of the period are compared with the current date and time and are
             ' inclusive. If Fecha_Final holds a date with time 00:00, the question stops appearing
             ' from the start of that day.
-            Qy1.Where(New TField("A", "Pregunta_Fecha_Inicial"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
-            Qy1.Where(New TField("A", "Pregunta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+            Qy1.Where(New TField("A", "Pregunta_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            Qy1.Where(New TField("A", "Pregunta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
             Qy1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             Qy1.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             Qy1.Where(New TField("B", "Pregunta_id"), OperadoresFiltros.Igual, New TField("A", "Pregunta_Id"))
@@ -303,8 +303,8 @@ Public Class TPreguntas
             Qy2.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             Qy2.Where(New TField("A", "Pregunta_Tipo"), OperadoresFiltros.Igual, New TValue(AccesoTablas.TipoPreguntas.SiNo))
             Qy2.Where(New TField("A", "Pregunta_Activa"), OperadoresFiltros.Igual, New TValue(1))
-            Qy2.Where(New TField("A", "Pregunta_Fecha_Inicial"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
-            Qy2.Where(New TField("A", "Pregunta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+            Qy2.Where(New TField("A", "Pregunta_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            Qy2.Where(New TField("A", "Pregunta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
             Qy2.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             Qy2.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
             Qy2.Where(New TField("B", "Pregunta_id"), OperadoresFiltros.Igual, New TField("A", "Pregunta_Id"))

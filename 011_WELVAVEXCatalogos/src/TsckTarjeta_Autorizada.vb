@@ -268,15 +268,15 @@ Public Class TsckTarjeta_Autorizada
                 ' operation are listed.
                 .Where(New TField("A", "Operacion_Id"), , New TField("C", "Tarjeta_Operacion_Id"))
                 ' The set holds AP, PR and RE, so vouchers in any other state are not listed.
-                .Where(New TField("A", "Estado"), OperadoresFiltros.Entre, New TConjunto("'AP','PR','RE'"))
+                .Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("'AP','PR','RE'"))
                 ' Both date bounds apply only when pFechaDesde is given. They are compared as text
                 ' in FechaSQL format, so the parameters must use that format.
                 If pFechaDesde <> String.Empty Then
-                    .Where(New TDateTOString(New TField("A", "Fecha"), FormatoFechas.FechaSQL, ""), OperadoresFiltros.Mayor_Igual, New TValue(pFechaDesde))
-                    .Where(New TDateTOString(New TField("A", "Fecha"), FormatoFechas.FechaSQL, ""), OperadoresFiltros.Menor_Igual, New TValue(pFechaHasta))
+                    .Where(New TDateTOString(New TField("A", "Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                    .Where(New TDateTOString(New TField("A", "Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
                 End If
 
-                .OrdenBy(New TField("A", "Caja_Id"), TipoOrden.Ascendent)
+                .OrdenBy(New TField("A", "Caja_Id"), TipoOrden.Ascendente)
 
                 If (.Open) Then
                     _Eof = (.RowCount <= 0)
@@ -353,22 +353,22 @@ Public Class TsckTarjeta_Autorizada
                 .From(New TFrom("sckTarjeta_Autorizada", "FPT", True))
                 .Where(New TField("FPT", "Emp_Id"), , New TValue(_Cols.Emp_Id))
 
-                .Where(New TField("FPT", "TipoDoc_Id"), OperadoresFiltros.Igual_Que, New TValue(_Cols.TipoDoc_id))
-                .Where(New TField("FPT", "Suc_Id"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Suc_Id))
-                .Where(New TField("FPT", "Caja_Id"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Caja_Id))
-                .Where(New TField("FPT", "Autorizador_Id"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Autorizador_Id))
+                .Where(New TField("FPT", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                .Where(New TField("FPT", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("FPT", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .Where(New TField("FPT", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Autorizador_Id))
 
-                .Where(New TField("FPT", "Referencia"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Referencia))
+                .Where(New TField("FPT", "Referencia"), OperadoresFiltros.Igual, New TValue(_Cols.Referencia))
 
                 ' Together with the next group, these limit the candidates to rows with Trans_id
                 ' AV or DA and Estado AP or PR.
                 .WhereOR(False, True, _
-                       New TWhere(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual_Que, New TValue("AV")), _
-                       New TWhere(New TField("FPT", "Estado"), OperadoresFiltros.Igual_Que, New TValue("AP")), Nothing)
+                       New TWhere(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual, New TValue("AV")), _
+                       New TWhere(New TField("FPT", "Estado"), OperadoresFiltros.Igual, New TValue("AP")), Nothing)
 
                 .WhereOR(False, False, _
-                       New TWhere(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual_Que, New TValue("DA")), _
-                       New TWhere(New TField("FPT", "Estado"), OperadoresFiltros.Igual_Que, New TValue("PR")), Nothing)
+                       New TWhere(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual, New TValue("DA")), _
+                       New TWhere(New TField("FPT", "Estado"), OperadoresFiltros.Igual, New TValue("PR")), Nothing)
 
                 If (.Open()) Then
 
@@ -383,11 +383,11 @@ Public Class TsckTarjeta_Autorizada
                         With qryDevolucion
                             .Selected(New TField("A", "Factura_Id"))
                             .From(New TFrom("Factura_Devolucion", "A", True))
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("A", "TipoDoc_Factura"), OperadoresFiltros.Igual_Que, New TValue(_Cols.TipoDoc_id))
-                            .Where(New TField("A", "Suc_Factura"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Suc_Id))
-                            .Where(New TField("A", "Caja_Factura"), OperadoresFiltros.Igual_Que, New TValue(_Cols.Caja_Id))
-                            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual_Que, New TValue(lngFacturaId))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("A", "TipoDoc_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                            .Where(New TField("A", "Suc_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                            .Where(New TField("A", "Caja_Factura"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(lngFacturaId))
                             If .Open Then
                                 ' Any row in Factura_Devolucion for this invoice blocks the void.
                                 ' A failed lookup also blocks it.
@@ -471,17 +471,17 @@ Public Class TsckTarjeta_Autorizada
                 .Selected(New TField("FPT", "NumeroMerchantID"))
                 .Selected(New TField("FPT", "Modo_Entrada"))
                 .From(New TFrom("sckTarjeta_Autorizada", "FPT", True))
-                .Where(New TField("FPT", "Emp_Id"), OperadoresFiltros.Igual_Que, New TValue(pEmpId))
-                .Where(New TField("FPT", "TipoDoc_Id"), OperadoresFiltros.Igual_Que, New TValue(pTipoDoc_Id))
-                .Where(New TField("FPT", "Suc_Id"), OperadoresFiltros.Igual_Que, New TValue(pSuc_Id))
-                .Where(New TField("FPT", "Caja_Id"), OperadoresFiltros.Igual_Que, New TValue(pCaja_Id))
-                .Where(New TField("FPT", "Factura_Id"), OperadoresFiltros.Igual_Que, New TValue(pFactura_Id))
-                .Where(New TField("FPT", "Guid"), OperadoresFiltros.Igual_Que, New TValue(pGuid))
-                .Where(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual_Que, New TValue("AV"))
-                .Where(New TField("FPT", "Estado"), OperadoresFiltros.Igual_Que, New TValue("AP"))
+                .Where(New TField("FPT", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+                .Where(New TField("FPT", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+                .Where(New TField("FPT", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("FPT", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
+                .Where(New TField("FPT", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_Id))
+                .Where(New TField("FPT", "Guid"), OperadoresFiltros.Igual, New TValue(pGuid))
+                .Where(New TField("FPT", "Trans_id"), OperadoresFiltros.Igual, New TValue("AV"))
+                .Where(New TField("FPT", "Estado"), OperadoresFiltros.Igual, New TValue("AP"))
                 ' Rows come back in Detalle_Id order, so payments appear in the order they were
                 ' recorded.
-                .OrdenBy(New TField("FPT", "Detalle_Id"), TipoOrden.Ascendent)
+                .OrdenBy(New TField("FPT", "Detalle_Id"), TipoOrden.Ascendente)
 
                 If (.Open()) Then
                     If .RowCount > 0 Then

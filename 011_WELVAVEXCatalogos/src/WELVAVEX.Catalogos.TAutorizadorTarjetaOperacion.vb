@@ -142,7 +142,7 @@ Public Class TAutorizadorTarjetaOperacion
                 If Param.TipoFiltro = TParam.Id Then
                     .Where(New TField("A", "Tarjeta_Operacion_id"), , New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Tarjeta_Operacion_Nombre"), Operador_Like, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Tarjeta_Operacion_Nombre"), Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Autorizador Then
                     .Where(New TField("A", "Autorizador_Id"), , New TValue(Param.Autorizador))
                 End If

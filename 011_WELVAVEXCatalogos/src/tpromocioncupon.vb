@@ -132,10 +132,10 @@ Public Class TPromocionCupon
             _Qdetalle = New TQuery(_Transaccion.Conexion)
             _Qdetalle.Selected(New TField("Consecutivo"))
             _Qdetalle.From(New TFrom("Promocion_Cupon_Articulo", "A", True))
-            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             ' Trim raises on Nothing, so the argument has to be a string, at least "".
-            If pArticulo_Id.Trim <> "" Then _Qdetalle.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticulo_Id))
+            If pArticulo_Id.Trim <> "" Then _Qdetalle.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             If Not _Qdetalle.Open Then Throw New Exception(_Qdetalle.MSG_Error)
             For Each row As DataRow In _Qdetalle.Data.Rows
                 ' One TBitTablaBorrar is reused; table name and Consecutivo are set again before
@@ -160,10 +160,10 @@ Public Class TPromocionCupon
             _Qdetalle2 = New TQuery(_Transaccion.Conexion)
             _Qdetalle2.Selected(New TField("Consecutivo"))
             _Qdetalle2.From(New TFrom("Promocion_Cupon_Cliente", "A", True))
-            _Qdetalle2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Qdetalle2.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Qdetalle2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Qdetalle2.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             ' 0 or a negative id means all clients of the promotion.
-            If pCliente_Id > 0 Then _Qdetalle2.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.opIgual, New TValue(pCliente_Id))
+            If pCliente_Id > 0 Then _Qdetalle2.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente_Id))
             If Not _Qdetalle2.Open Then Throw New Exception(_Qdetalle2.MSG_Error)
             For Each row As DataRow In _Qdetalle2.Data.Rows
                 _borrar.Col.Tabla_Nombre = "Promocion_Cupon_Cliente"
@@ -186,10 +186,10 @@ Public Class TPromocionCupon
             _Qdetalle2 = New TQuery(_Transaccion.Conexion)
             _Qdetalle2.Selected(New TField("Consecutivo"))
             _Qdetalle2.From(New TFrom("Promocion_Cupon_Tipo_Cliente", "A", True))
-            _Qdetalle2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Qdetalle2.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Qdetalle2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Qdetalle2.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             ' 0 or a negative id means all client types of the promotion.
-            If pTipoCliente_Id > 0 Then _Qdetalle2.Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.opIgual, New TValue(pTipoCliente_Id))
+            If pTipoCliente_Id > 0 Then _Qdetalle2.Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.Igual, New TValue(pTipoCliente_Id))
             If Not _Qdetalle2.Open Then Throw New Exception(_Qdetalle2.MSG_Error)
             For Each row As DataRow In _Qdetalle2.Data.Rows
                 _borrar.Col.Tabla_Nombre = "Promocion_Cupon_Tipo_Cliente"
@@ -222,8 +222,8 @@ Public Class TPromocionCupon
             _Qdetalle = New TQuery(_Transaccion.Conexion)
             _Qdetalle.Selected(New TField("Consecutivo"))
             _Qdetalle.From(New TFrom("Promocion_Cupon_Sucursal", "A", True))
-            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _Qdetalle.Open Then Throw New Exception(_Qdetalle.MSG_Error)
             For Each rowBorrar In _Qdetalle.Data.Rows
                 _borrar.Col.Tabla_Nombre = "Promocion_Cupon_Sucursal"
@@ -234,8 +234,8 @@ Public Class TPromocionCupon
             _Qdetalle.Clear()
             _Qdetalle.Selected(New TField("Consecutivo"))
             _Qdetalle.From(New TFrom("Promocion_Cupon", "A", True))
-            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Qdetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Qdetalle.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _Qdetalle.Open Then Throw New Exception(_Qdetalle.MSG_Error)
             For Each row As DataRow In _Qdetalle.Data.Rows
                 _borrar.Col.Tabla_Nombre = "Promocion_Cupon"
@@ -258,8 +258,8 @@ Public Class TPromocionCupon
         Try
             'articulos
             _delete.Table = "Promocion_Cupon_Articulo"
-            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _delete.Execute() Then
                 _MsgError = _delete.MSG_Error
                 Return False
@@ -270,8 +270,8 @@ Public Class TPromocionCupon
             _delete.Clear()
             'clientes
             _delete.Table = "Promocion_Cupon_Cliente"
-            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _delete.Execute() Then
                 _MsgError = _delete.MSG_Error
                 Return False
@@ -280,8 +280,8 @@ Public Class TPromocionCupon
             _delete.Clear()
             'sucursales
             _delete.Table = "Promocion_Cupon_Sucursal"
-            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _delete.Execute() Then
                 _MsgError = _delete.MSG_Error
                 Return False
@@ -290,8 +290,8 @@ Public Class TPromocionCupon
             _delete.Clear()
             'Tipos de clientes
             _delete.Table = "Promocion_Cupon_Tipo_Cliente"
-            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _delete.Execute() Then
                 _MsgError = _delete.MSG_Error
                 Return False
@@ -323,8 +323,8 @@ Public Class TPromocionCupon
             ' at the header table without old filters.
             If Not EliminarDetallePromo(_Delete) Then Throw New Exception(_MsgError)
             _Delete.Table = "Promocion_Cupon"
-            _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _Delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            _Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Delete.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If Not _Delete.Execute Then
                 Throw New Exception(_Delete.MSG_Error)
             End If
@@ -364,8 +364,8 @@ Public Class TPromocionCupon
             qFrom.Selected(New TField("A", "Promocion_Aplica_Tipo_Cliente"))
             qFrom.Selected(New TField("A", "Promocion_Fec_Actualizacion"))
             qFrom.From(New TFrom("Promocion_Cupon", "A", True))
-            qFrom.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            qFrom.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            qFrom.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            qFrom.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If qFrom.Open Then
                 ' A missing promotion returns False with "No hay datos" and resets _Cols. Callers
                 ' have to tell this apart from a query failure, which also returns False.
@@ -413,11 +413,11 @@ Public Class TPromocionCupon
             Qry.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Inicio"), FormatoFechas.ddMMyyyy, "Inicia"))
             Qry.Selected(New TDateTOString(New TField("A", "Promocion_Fecha_Final"), FormatoFechas.ddMMyyyy, "Finaliza"))
             Qry.From(New TFrom("Promocion_Cupon", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Qry.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                Qry.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Qry.Open Then
                 ' _Cols is reset because the result is a list, not one record.
@@ -455,9 +455,9 @@ Public Class TPromocionCupon
                             Qry.Clear()
                             Qry.Selected(New TField("A", "Emp_Id"))
                             Qry.From(New TFrom("Promocion_Cupon_Sucursal", "A", True))
-                            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-                            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_filaFiltrar.Item("Suc_id")))
-                            Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(Param.Promocion))
+                            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_filaFiltrar.Item("Suc_id")))
+                            Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(Param.Promocion))
                             If Qry.Open Then
                                 If Qry.RowCount > 0 Then
                                     _filaFiltrar.Item("Activo") = True
@@ -532,32 +532,32 @@ Public Class TPromocionCupon
             Dim join As TJoin = New TJoin(TTipoJoin.INNER, "SubCategoria_Articulo", "B1", True)
             Dim join2, join3, join4, join5, join6 As TJoin
             With join
-                .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-                .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
+                .Where(New TField("A1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                .Where(New TField("A1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
             End With
 
             join2 = New TJoin(TTipoJoin.INNER, "SubCategoria2_Articulo", "C1", True)
             With join2
-                .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-                .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
-                .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "SubCategoria_Id"))
+                .Where(New TField("C1", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                .Where(New TField("C1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+                .Where(New TField("C1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
             End With
 
             join3 = New TJoin(TTipoJoin.INNER, "SubCategoria3_Articulo", "D1", True)
             With join3
-                .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C1", "Emp_Id"))
-                .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "Categoria_Id"))
-                .Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria_Id"))
-                .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria2_Id"))
+                .Where(New TField("D1", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+                .Where(New TField("D1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+                .Where(New TField("D1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+                .Where(New TField("D1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
             End With
 
             join4 = New TJoin(TTipoJoin.INNER, "SubCategoria4_Articulo", "E1", True)
             With join4
-                .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D1", "Emp_Id"))
-                .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "Categoria_Id"))
-                .Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria_Id"))
-                .Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria2_Id"))
-                .Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria3_Id"))
+                .Where(New TField("E1", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+                .Where(New TField("E1", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+                .Where(New TField("E1", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+                .Where(New TField("E1", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+                .Where(New TField("E1", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
             End With
 
             join5 = New TJoin(TTipoJoin.INNER, "Articulo", "A", True)
@@ -567,31 +567,31 @@ Public Class TPromocionCupon
                 ' reaches that level, so these conditions and those joins have to stay in step.
                 Select Case _Parametros.SubNivelesCategoria
                     Case 5
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("E1", "Emp_Id"))
-                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "Categoria_Id"))
-                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria_Id"))
-                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria2_Id"))
-                        .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria3_Id"))
-                        .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.opIgual, New TField("E1", "SubCategoria4_Id"))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id"))
+                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E1", "Categoria_Id"))
+                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria_Id"))
+                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria2_Id"))
+                        .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria3_Id"))
+                        .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("E1", "SubCategoria4_Id"))
                     Case 4
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D1", "Emp_Id"))
-                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "Categoria_Id"))
-                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria_Id"))
-                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria2_Id"))
-                        .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.opIgual, New TField("D1", "SubCategoria3_Id"))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D1", "Emp_Id"))
+                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D1", "Categoria_Id"))
+                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria_Id"))
+                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria2_Id"))
+                        .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("D1", "SubCategoria3_Id"))
                     Case 3
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C1", "Emp_Id"))
-                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "Categoria_Id"))
-                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria_Id"))
-                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.opIgual, New TField("C1", "SubCategoria2_Id"))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C1", "Emp_Id"))
+                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C1", "Categoria_Id"))
+                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria_Id"))
+                        .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("C1", "SubCategoria2_Id"))
                     Case 2
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B1", "Emp_Id"))
-                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "Categoria_Id"))
-                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.opIgual, New TField("B1", "SubCategoria_Id"))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B1", "Emp_Id"))
+                        .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B1", "Categoria_Id"))
+                        .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("B1", "SubCategoria_Id"))
                 End Select
             End With
             join6 = New TJoin(TTipoJoin.INNER, "Articulo_x_Proveedor", "B", True)
-            join6.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
+            join6.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             _Qry.Selected(New TField("A", "Articulo_Id"))
             _Qry.Selected(New TField("A", "Emp_Id"))
@@ -602,44 +602,44 @@ Public Class TPromocionCupon
             If _Parametros.SubNivelesCategoria >= 4 Then _Qry.From(join3)
             If _Parametros.SubNivelesCategoria >= 5 Then _Qry.From(join4)
             _Qry.From(join5)
-            _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.Casas <> "Todas" Then
-                _Qry.Where(New TField("A", "Casa_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Casas))
+                _Qry.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
             ' "Todas" means no filter. Otherwise Param.Categorias is matched against Consecutivo
             ' of the deepest level in use.
             If Param.Categorias <> "Todas" Then
                 Select Case _Parametros.SubNivelesCategoria
                     Case 5
-                        _Qry.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        _Qry.Where(New TField("E1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 4
-                        _Qry.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        _Qry.Where(New TField("D1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 3
-                        _Qry.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        _Qry.Where(New TField("C1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                     Case 2
-                        _Qry.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.opIn, New TConjunto(Param.Categorias))
+                        _Qry.Where(New TField("B1", "Consecutivo"), OperadoresFiltros.En, New TConjunto(Param.Categorias))
                 End Select
             End If
             If Param.TipoFiltro = TParam.Nombre Then
                 ' The LIKE runs on the name joined to the id, so a single text can match either
                 ' the name or the code.
-                _Qry.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                _Qry.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
-            _Qry.OrdenBy("A", "Articulo_Nombre", TipoOrden.ASC)
+            _Qry.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             ' An article with several suppliers would show up once per supplier through
             ' Articulo_x_Proveedor. Distinct keeps one row per article.
             If Param.Proveedores <> "Todos" Then
                 _Qry.Distinct = True
                 _Qry.From(join6)
-                _Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Proveedores))
+                _Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.En, New TConjunto(Param.Proveedores))
             End If
-            _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.Casas <> "Todas" Then
-                _Qry.Where(New TField("A", "Casa_Id"), OperadoresFiltros.opIn, New TConjunto(Param.Casas))
+                _Qry.Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(Param.Casas))
             End If
 
             ' Articles flagged Articulo_Servicio_Externo = 1 are never offered for a promotion.
-            _Qry.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.opDiferente, New TValue(1))
+            _Qry.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(1))
             If _Qry.Open Then
                 _Lista = (From _row In _Qry.Data.Rows
                          Select New TRegArticulo() With {.Articulo_Id = _row("Articulo_Id"), _
@@ -707,12 +707,12 @@ Public Class TPromocionCupon
 
             _Qry.From(New TFrom("Promocion_Cupon_Articulo", "A", True))
             _Qry.From(New TFrom("Articulo_Info", "B", True))
-            _Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            _Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+            _Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' Article names come from Articulo_Info, joined on company and article. An article
             ' with no row there is left out of the result.
-            _Qry.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_id"))
-            _Qry.Where(New TField("B", "Articulo_id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_id"))
+            _Qry.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            _Qry.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
             If _Qry.Open Then
                 _Eof = _Qry.RowCount <= 0
                 Clear()
@@ -745,9 +745,9 @@ Public Class TPromocionCupon
             updt.SetValue("Promocion_Cupon_Piezas_Base", New TValue(pDato.PiezaBase))
             updt.SetValue("Promocion_Cupon_Piezas_Nocobradas", New TValue(pDato.PiezaNoCobrada))
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(Now))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pDato.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(pDato.Promocion_Id))
-            updt.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pDato.Articulo_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pDato.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(pDato.Promocion_Id))
+            updt.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pDato.Articulo_Id))
             If Not updt.Execute() Then Throw New Exception(updt.MSG_Error)
             If updt.Execute Then
                 Return True
@@ -799,9 +799,9 @@ Public Class TPromocionCupon
         Try
             Dim borrar As New TDelete(_Transaccion.Conexion)
             borrar.Table = "Promocion_Cupon_Articulo"
-            borrar.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            borrar.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
-            borrar.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticulo_Id))
+            borrar.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            borrar.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
+            borrar.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             If borrar.Execute Then
                 Return True
@@ -832,11 +832,11 @@ Public Class TPromocionCupon
             Qry.Selected(New TField("A", "Promocion_Fecha_Inicio", "Inicia"))
             Qry.Selected(New TField("A", "Promocion_Fecha_Final", "Finaliza"))
             Qry.From(New TFrom("Promocion_Cupon", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                Qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Qry.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.opLike, New TConjunto(Param.Nombre))
+                Qry.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Qry.Open Then
 
@@ -899,7 +899,7 @@ Public Class TPromocionCupon
         Dim qry As New TQuery(_Transaccion.Conexion)
         qry.Selected(New TMax(New TField("A", "Promocion_Cupon_Id"), "Maximo"))
         qry.From(New TFrom("Promocion_Cupon", "A", True))
-        qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+        qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If qry.Open Then
             If (IsDBNull(qry.Data.Rows(0).Item("Maximo"))) Then
@@ -942,28 +942,28 @@ Public Class TPromocionCupon
         ' The chain Empresa, Nivel1, Nivel2, Nivel3, Sucursal is joined on each parent's keys. The
         ' > 0 tests leave out rows with id 0 at every level, and only branches whose Suc_CEDI
         ' equals Param.EsCedi are listed.
-        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-        Qry.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.opMayor, New TValue(0))
-        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-        Qry.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("B", "Nivel1_Id"))
-        Qry.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.opMayor, New TValue(0))
-        Qry.Where(New TField("D", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-        Qry.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel1_Id"))
-        Qry.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("C", "Nivel2_Id"))
-        Qry.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.opMayor, New TValue(0))
-        Qry.Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-        Qry.Where(New TField("E", "Suc_Id"), OperadoresFiltros.opMayor, New TValue(0))
-        Qry.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.opIgual, New TValue(Param.EsCedi))
-        Qry.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel1_Id"))
-        Qry.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel2_Id"))
-        Qry.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.opIgual, New TField("D", "Nivel3_Id"))
+        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qry.Where(New TField("B", "Nivel1_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        Qry.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_Id"))
+        Qry.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Qry.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+        Qry.Where(New TField("D", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_Id"))
+        Qry.Where(New TField("D", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_Id"))
+        Qry.Where(New TField("D", "Nivel3_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Qry.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+        Qry.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        Qry.Where(New TField("E", "Suc_CEDI"), OperadoresFiltros.Igual, New TValue(Param.EsCedi))
+        Qry.Where(New TField("E", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_Id"))
+        Qry.Where(New TField("E", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_Id"))
+        Qry.Where(New TField("E", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("D", "Nivel3_Id"))
 
-        Qry.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.ASC)
-        Qry.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.ASC)
-        Qry.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.ASC)
-        Qry.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.ASC)
-        Qry.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.ASC)
+        Qry.OrdenBy(New TField("A", "Emp_Nombre"), TipoOrden.Ascendente)
+        Qry.OrdenBy(New TField("B", "Nivel1_Nombre"), TipoOrden.Ascendente)
+        Qry.OrdenBy(New TField("C", "Nivel2_Nombre"), TipoOrden.Ascendente)
+        Qry.OrdenBy(New TField("D", "Nivel3_Nombre"), TipoOrden.Ascendente)
+        Qry.OrdenBy(New TField("E", "Suc_Nombre"), TipoOrden.Ascendente)
 
 
         If Qry.Open Then
@@ -1023,8 +1023,8 @@ Public Class TPromocionCupon
             Dim updt As New TUpdate(_Transaccion.Conexion)
             updt.Table = "Promocion_Cupon"
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(pFecha_Act))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If updt.Execute Then
                 Return True
             Else
@@ -1041,8 +1041,8 @@ Public Class TPromocionCupon
             Dim updt As New TUpdate(_Transaccion.Conexion)
             updt.Table = "Promocion_Cupon_Sucursal"
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(pFecha_Act))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If updt.Execute Then
                 Return True
             Else
@@ -1062,9 +1062,9 @@ Public Class TPromocionCupon
             Dim qry As New TQuery(_Transaccion.Conexion)
             qry.Selected(New TField("A", "Promocion_Cupon_Id"))
             qry.From(New TFrom("Promocion_Cupon_Sucursal", "A", True))
-            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpId))
-            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucId))
-            qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(pPromId))
+            qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
+            qry.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(pPromId))
 
             ' When Open fails, the error is raised, so the caller does not take the branch as
             ' unlinked.
@@ -1104,9 +1104,9 @@ Public Class TPromocionCupon
         Try
             Dim qry As New TDelete(_Transaccion.Conexion)
             qry.Table = "Promocion_Cupon_Sucursal"
-            qry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpId))
-            qry.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(pPromId))
-            qry.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucId))
+            qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpId))
+            qry.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(pPromId))
+            qry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucId))
             If Not qry.Execute() Then
                 Throw New Exception(qry.MSG_Error)
             End If
@@ -1138,20 +1138,20 @@ Public Class TPromocionCupon
                 ' back through pPromo.
                 .Selected(New TConcat("A", "Promocion_Cupon_Id", "A", "Promocion_Nombre", "Promocion", "-"))
                 .From(New TFrom("Promocion_Cupon", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField(_Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField(_Cols.Emp_Id))
                 ' The promotion being edited is left out, so its own articles never count as a
                 ' conflict.
-                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opDiferente, New TField(_Cols.Promocion_Cupon_Id))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Diferente, New TField(_Cols.Promocion_Cupon_Id))
                 'fechas se encuentre inicio entre la fecha de otras promociones
                 .WhereOR( _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Inicio"), _
-                            OperadoresFiltros.opMenorIgual, _
+                            OperadoresFiltros.MenorOIgual, _
                             New TValue(pFecha_Inicial) _
                         ), _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Final"), _
-                            OperadoresFiltros.opMayorIgual, _
+                            OperadoresFiltros.MayorOIgual, _
                             New TValue(pFecha_Inicial) _
                         ) _
                         )
@@ -1159,12 +1159,12 @@ Public Class TPromocionCupon
                 .WhereOR( _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Inicio"), _
-                             OperadoresFiltros.opMenorIgual, _
+                             OperadoresFiltros.MenorOIgual, _
                             New TValue(pFecha_Final) _
                         ), _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Final"), _
-                            OperadoresFiltros.opMayorIgual, _
+                            OperadoresFiltros.MayorOIgual, _
                             New TValue(pFecha_Final) _
                         ) _
                         )
@@ -1183,9 +1183,9 @@ Public Class TPromocionCupon
                             .Clear()
                             .Selected(New TField("A", "Articulo_id"))
                             .From(New TFrom("Promocion_Cupon_Articulo", "A", True))
-                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                            .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Pro_id))
-                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticuloId))
+                            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Pro_id))
+                            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
 
                         End With
                         If qArt.Open Then
@@ -1221,8 +1221,8 @@ Public Class TPromocionCupon
         ' Quitamos los anteriormente asociados
         Dim delt As New TDelete(_Transaccion.Conexion)
         delt.Table = "Promocion_Cupon_Articulo"
-        delt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+        delt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
         If delt.Execute Then
             Return True
         Else
@@ -1234,8 +1234,8 @@ Public Class TPromocionCupon
         ' Quitamos los anteriormente asociados
         Dim delt As New TDelete(_Transaccion.Conexion)
         delt.Table = "Promocion_Cupon_Cliente"
-        delt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+        delt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
         If delt.Execute Then
             Return True
         Else
@@ -1247,8 +1247,8 @@ Public Class TPromocionCupon
         ' Quitamos los anteriormente asociados
         Dim delt As New TDelete(_Transaccion.Conexion)
         delt.Table = "Promocion_Cupon_Tipo_Cliente"
-        delt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+        delt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        delt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
         If delt.Execute Then
             Return True
         Else
@@ -1285,18 +1285,18 @@ Public Class TPromocionCupon
             With qPromos
                 .Selected(New TField("A", "Promocion_Cupon_Id"))
                 .From(New TFrom("Promocion_Cupon", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField(_Cols.Emp_Id))
-                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opDiferente, New TField(_Cols.Promocion_Cupon_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField(_Cols.Emp_Id))
+                .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Diferente, New TField(_Cols.Promocion_Cupon_Id))
                 'fechas se encuentre inicio entre la fecha de otras promociones
                 .WhereOR( _
                            New TWhere( _
                              New TField("A", "Promocion_Fecha_Inicio"), _
-                             OperadoresFiltros.opMenorIgual, _
+                             OperadoresFiltros.MenorOIgual, _
                              New TValue(_Cols.Fecha_Inicio) _
                          ), _
                            New TWhere( _
                              New TField("A", "Promocion_Fecha_Final"), _
-                             OperadoresFiltros.opMayorIgual, _
+                             OperadoresFiltros.MayorOIgual, _
                              New TValue(_Cols.Fecha_Inicio) _
                          ), True _
                          )
@@ -1304,12 +1304,12 @@ Public Class TPromocionCupon
                 .WhereOR( _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Inicio"), _
-                            OperadoresFiltros.opMenorIgual, _
+                            OperadoresFiltros.MenorOIgual, _
                             New TValue(_Cols.Fecha_Final) _
                         ), _
                           New TWhere( _
                             New TField("A", "Promocion_Fecha_Final"), _
-                            OperadoresFiltros.opMayorIgual, _
+                            OperadoresFiltros.MayorOIgual, _
                             New TValue(_Cols.Fecha_Final) _
                         ) _
                         )
@@ -1326,10 +1326,10 @@ Public Class TPromocionCupon
                             .Clear()
                             .Selected(New TField("Articulo_Id"))
                             .From(New TFrom("Promocion_Cupon_Articulo", True))
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                             ' This reads the articles of the current promotion, not of r1. The
                             ' inner query compares each of them with r1's articles.
-                            .Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+                            .Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
                         End With
 
                         If qArt.Open Then
@@ -1340,11 +1340,11 @@ Public Class TPromocionCupon
                                         .Clear()
                                         .Selected(New TField("A", "Articulo_id"))
                                         .From(New TFrom("Promocion_Cupon_Articulo", "A", True))
-                                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+                                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                                         ' An article that appears both here and in r1 is a
                                         ' conflict.
-                                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(r1.Item("Promocion_Cupon_Id")))
-                                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(r2.Item("Articulo_Id")))
+                                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(r1.Item("Promocion_Cupon_Id")))
+                                        .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(r2.Item("Articulo_Id")))
                                     End With
                                     If qArtEsp.Open Then
                                         If qArtEsp.RowCount > 0 Then
@@ -1420,8 +1420,8 @@ Public Class TPromocionCupon
             Dim updt As New TUpdate(_Transaccion.Conexion)
             updt.Table = "Promocion_Cupon"
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(pFecha_Act))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If updt.Execute Then
                 Return True
             Else
@@ -1441,8 +1441,8 @@ Public Class TPromocionCupon
             Dim updt As New TUpdate(_Transaccion.Conexion)
             updt.Table = "Promocion_Cupon_Sucursal"
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(pFecha_Act))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If updt.Execute Then
                 Return True
             Else
@@ -1483,8 +1483,8 @@ Public Class TPromocionCupon
             updt.SetValue("Promocion_Aplica_Cliente", New TValue(_Cols.Promocion_Aplica_Cliente))
             updt.SetValue("Promocion_Aplica_Tipo_Cliente", New TValue(_Cols.Promocion_Aplica_Tipo_Cliente))
             updt.SetValue("Promocion_Fec_Actualizacion", New TValue(Now))
-            updt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            updt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            updt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If updt.Execute Then
                 Return True
             Else
@@ -1502,8 +1502,8 @@ Public Class TPromocionCupon
         Try
             Dim dlt As New TDelete(_Transaccion.Conexion)
             dlt.Table = "Promocion_Cupon"
-            dlt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            dlt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            dlt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            dlt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If dlt.Execute Then
                 Return True
             Else
@@ -1520,8 +1520,8 @@ Public Class TPromocionCupon
         Try
             Dim dlt As New TDelete(_Transaccion.Conexion)
             dlt.Table = "Promocion_Cupon_Sucursal"
-            dlt.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            dlt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Promocion_Cupon_Id))
+            dlt.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            dlt.Where(New TField("Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Promocion_Cupon_Id))
             If dlt.Execute Then
                 Return True
             Else

@@ -101,7 +101,7 @@ Partial Public Class TPrefacProforma
 
             ' Computed column Detalle_Empaques is Detalle_Cantidad times Detalle_Factor_Unidades.
             ' For example, quantity 3 with factor 12 gives 36.
-            Dim _Cantidad As New TExpOperation(New TField("A", "Detalle_Cantidad", "Cantidad"), OperacionExp.Multiplicar, New TField("A", "Detalle_Factor_Unidades", "Factor"), "Detalle_Empaques")
+            Dim _Cantidad As New TExpOperation(New TField("A", "Detalle_Cantidad", "Cantidad"), OperacionExp.Mult, New TField("A", "Detalle_Factor_Unidades", "Factor"), "Detalle_Empaques")
             Dim _Qry As New TQuery(_Transaccion.Conexion)
 
             _Qry.Selected(New TField("A", "Emp_Id"))

@@ -103,7 +103,7 @@ Partial Public Class TDespacho
             cQuery.Selected(New TField("B", "Articulo_Dias_Vence"))
             cQuery.Selected(New TField("B", "Articulo_Decimales"))
             ' Empaques always starts at 0 as a numeric column so callers can fill it in.
-            cQuery.Selected(New TCast(New TValue(0), TypeField.Numerico, "Empaques"))
+            cQuery.Selected(New TCast(New TValue(0), TypeField.Float, "Empaques"))
             cQuery.Selected(New TField("A", "Detalle_Cantidad_Pedida", "Pedida"))
 
 
@@ -180,7 +180,7 @@ Partial Public Class TDespacho
             cQuery.Selected(New TField("B", "Articulo_Nombre", "Nombre"))
             cQuery.Selected(New TField("B", "Articulo_Codigo_Principal", "Equivalente"))
             cQuery.Selected(New TField("B", "Articulo_Factor_Unidades", "Factor"))
-            cQuery.Selected(New TCast(New TValue(0), TypeField.Numerico, "Empaques"))
+            cQuery.Selected(New TCast(New TValue(0), TypeField.Float, "Empaques"))
             cQuery.Selected(New TField("A", "Detalle_Cantidad_Pedida", "Pedida"))
             ' In the "PR" state nothing is audited yet. The ordered quantity stands in as the
             ' audited one and each line counts as one bundle.

@@ -270,16 +270,16 @@ Partial Public Class TDespacho
             End If
             Dim SP = New TStoreProcedure(_Transaccion.Conexion)
             SP.SpName = "INV_Despacho_SubPed_NoDesp"
-            SP.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.admInput)
-            SP.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.admInput)
-            SP.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.admInput)
-            SP.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.admInput)
-            SP.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.admInput)
-            SP.Param(New TValue(pUsuario_id), TTipoParamSP.admInput)
+            SP.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(pUsuario_id), TTipoParamSP.Input)
             ' The current state and the guide id are passed along with the keys and the acting
             ' user.
-            SP.Param(New TValue(_Cols.Estado), TTipoParamSP.admInput)
-            SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.admInput)
+            SP.Param(New TValue(_Cols.Estado), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.Input)
             If Not SP.Execute Then
                 ' A procedure failure is logged and reported through _MsgError instead of being
                 ' thrown.

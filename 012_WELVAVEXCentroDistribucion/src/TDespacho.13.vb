@@ -38,16 +38,16 @@ Partial Public Class TDespacho
             Qy.From(New TFrom("Inv_Despacho_Detalle", "A", True))
             Qy.From(New TFrom("Articulo_Info", "B", True))
 
-            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CEDI_Id))
-            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Pedido_Id))
-            Qy.Where(New TField("A", "Subpedido_Id"), OperadoresFiltros._Igual, New TValue(_Cols.SubPedido_Id))
+            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Qy.Where(New TField("A", "Subpedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
             ' Articulo_Info is joined on Emp_Id and Articulo_Id. A line whose article has no
             ' matching row is not returned.
-            Qy.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Qy.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
-            Qy.OrdenBy("B", "Articulo_Nombre", TipoOrden._Ascendente)
+            Qy.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Qy.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+            Qy.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
             IsOk = Qy.Open()
             If IsOk Then
                 Qy.Data.TableName = "Detalle"
@@ -86,11 +86,11 @@ Partial Public Class TDespacho
             Qy1.Selected(New TField("Bodega_CEDI"))
 
             Qy1.From(New TFrom("Inv_Despacho_Encabezado", True))
-            Qy1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Emp_Id")))
-            Qy1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Suc_Id")))
-            Qy1.Where(New TField("Cedi_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("CEDI_Id")))
-            Qy1.Where(New TField("Pedido_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Pedido_Id")))
-            Qy1.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedidoOrigen))
+            Qy1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Emp_Id")))
+            Qy1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Suc_Id")))
+            Qy1.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("CEDI_Id")))
+            Qy1.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Pedido_Id")))
+            Qy1.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pSubpedidoOrigen))
             ' If the origin header is not found, Cliente_Id, Tipo and Bodega_CEDI keep
             ' whatever values _Cols already held.
             If Qy1.Open AndAlso Qy1.RowCount > 0 Then
@@ -207,11 +207,11 @@ Partial Public Class TDespacho
             Qy = New TQuery(_Transaccion.Conexion)
             Qy.Selected(New TField("A", "Desp_Estado"))
             Qy.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
-            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_id))
-            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_id))
-            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros._Igual, New TValue(pCEDI_id))
-            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros._Igual, New TValue(pPedido_id))
-            Qy.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
+            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(pCEDI_id))
+            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(pPedido_id))
+            Qy.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pSubpedido_id))
 
             IsOk = Qy.Open()
 
@@ -242,16 +242,16 @@ Partial Public Class TDespacho
             Qy.Selected(New TCount(New TField("A", "Articulo_id", "Nombre"), "Cont_Lineas"))
 
             Qy.From(New TFrom("Inv_Despacho_Detalle", "A", True))
-            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_id))
-            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_id))
-            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros._Igual, New TValue(pCEDI_id))
-            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros._Igual, New TValue(pPedido_id))
-            Qy.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
+            Qy.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Qy.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            Qy.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(pCEDI_id))
+            Qy.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(pPedido_id))
+            Qy.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pSubpedido_id))
 
             ' In AU, lines with no audited quantity are left out of both the sum and the line
             ' count.
             If Desp_Estado = _Desp_Estado_Auditado Then
-                Qy.Where(New TField("A", "Detalle_Cantidad_Auditada"), OperadoresFiltros._Mayor, New TValue(0))
+                Qy.Where(New TField("A", "Detalle_Cantidad_Auditada"), OperadoresFiltros.Mayor, New TValue(0))
             End If
 
             IsOk = Qy.Open()
@@ -281,11 +281,11 @@ Partial Public Class TDespacho
 
                 End If
 
-                Update.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_id))
-                Update.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_id))
-                Update.Where(New TField("Cedi_Id"), OperadoresFiltros._Igual, New TValue(pCEDI_id))
-                Update.Where(New TField("Pedido_Id"), OperadoresFiltros._Igual, New TValue(pPedido_id))
-                Update.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
+                Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+                Update.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(pCEDI_id))
+                Update.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(pPedido_id))
+                Update.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pSubpedido_id))
 
                 If Not Update.Execute Then
                     Throw New Exception(Update.MSG_Error)
@@ -296,11 +296,11 @@ Partial Public Class TDespacho
 
                     pDelete = New TDelete(_Transaccion.Conexion)
                     pDelete.Table = "Inv_Despacho_Encabezado"
-                    pDelete.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_id))
-                    pDelete.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_id))
-                    pDelete.Where(New TField("Cedi_Id"), OperadoresFiltros._Igual, New TValue(pCEDI_id))
-                    pDelete.Where(New TField("Pedido_Id"), OperadoresFiltros._Igual, New TValue(pPedido_id))
-                    pDelete.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pSubpedido_id))
+                    pDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+                    pDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+                    pDelete.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(pCEDI_id))
+                    pDelete.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(pPedido_id))
+                    pDelete.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pSubpedido_id))
 
                     If Not pDelete.Execute Then
                         Throw New Exception(pDelete.MSG_Error)
@@ -339,12 +339,12 @@ Partial Public Class TDespacho
             pUpdate.SetValue("Detalle_Cantidad_Pedida", New TValue(pDr.Item("Detalle_Cantidad_Pedida")))
             pUpdate.SetValue("Detalle_Cantidad_Auditada", New TValue(pDr.Item("Detalle_Cantidad_Auditada")))
 
-            pUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Emp_id")))
-            pUpdate.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Suc_id")))
-            pUpdate.Where(New TField("Cedi_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("CEDI_id")))
-            pUpdate.Where(New TField("Pedido_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Pedido_id")))
-            pUpdate.Where(New TField("SubPedido_Id"), OperadoresFiltros._Igual, New TValue(pDr.Item("SubPedido_id")))
-            pUpdate.Where(New TField("Articulo_id"), OperadoresFiltros._Igual, New TValue(pDr.Item("Articulo_id")))
+            pUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Emp_id")))
+            pUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Suc_id")))
+            pUpdate.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("CEDI_id")))
+            pUpdate.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Pedido_id")))
+            pUpdate.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(pDr.Item("SubPedido_id")))
+            pUpdate.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pDr.Item("Articulo_id")))
 
             IsOk = pUpdate.Execute
 

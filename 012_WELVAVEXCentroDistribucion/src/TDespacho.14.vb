@@ -129,7 +129,7 @@ Partial Public Class TDespacho
     ''' </summary>
     Private Sub Consultar_Documentos_Pendientes()
         ' A left join keeps queue entries that have no matching pre-invoice header.
-        Dim j As New TJoin(TTipoJoin.LeftJoin, "PV_Prefactura_Encabezado", "P", True)
+        Dim j As New TJoin(TTipoJoin.Left, "PV_Prefactura_Encabezado", "P", True)
 
         j.Where(New TField("P", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
         j.Where(New TField("P", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_id"))

@@ -17,7 +17,7 @@ Partial Public Class TDespacho
 
 		' Left join so invoices without a credit note still appear. The same join object is added
 		' to all four queries, so each one must alias its header table as "B".
-		Dim mJoin_1 As New TJoin(TTipoJoin.Left_Join, "Factura_Devolucion", "C", True)
+		Dim mJoin_1 As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "C", True)
 		mJoin_1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 		mJoin_1.Where(New TField("C", "TipoDoc_Factura"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
 		mJoin_1.Where(New TField("C", "Suc_Factura"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -41,7 +41,7 @@ Partial Public Class TDespacho
 		mQuery1.From(mJoin_1)
 		mQuery1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 		' Types 1 and 4 are the same values Actualizar_Estado_Factura writes for cash and credit.
-		mQuery1.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Dentro, New TConjunto("1, 4"))
+		mQuery1.Where(New TField("B", "Tipo_id"), OperadoresFiltros.En, New TConjunto("1, 4"))
 		mQuery1.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
 		mQuery1.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
 		mQuery1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -49,7 +49,7 @@ Partial Public Class TDespacho
 		mQuery1.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
 		mQuery1.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Igual, New TField("A", "Tipo_id"))
 		mQuery1.Where(New TField("B", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
-		mQuery1.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pDesde))
+		mQuery1.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pDesde))
 		mQuery1.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pHasta))
 		'********************Query para documentos transferidos de dev
 		Dim mQuery2 As New TQuery(_Transaccion.Conexion)
@@ -63,7 +63,7 @@ Partial Public Class TDespacho
 		mQuery2.From(New TFrom("Factura_Encabezado", "B", True))
 		mQuery2.From(mJoin_1)
 		mQuery2.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-		mQuery2.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Dentro, New TConjunto("1, 4"))
+		mQuery2.Where(New TField("B", "Tipo_id"), OperadoresFiltros.En, New TConjunto("1, 4"))
 		mQuery2.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
 		mQuery2.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
 		mQuery2.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -71,7 +71,7 @@ Partial Public Class TDespacho
 		mQuery2.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
 		mQuery2.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Igual, New TField("A", "Tipo_id"))
 		mQuery2.Where(New TField("B", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
-		mQuery2.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pDesde))
+		mQuery2.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pDesde))
 		mQuery2.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pHasta))
 
 		'********************Query para documentos transferidos de encab normal Histo
@@ -86,7 +86,7 @@ Partial Public Class TDespacho
 		mQuery3.From(New TFrom("Ticket_Encabezado", "B", True))
 		mQuery3.From(mJoin_1)
 		mQuery3.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-		mQuery3.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Dentro, New TConjunto("1, 4"))
+		mQuery3.Where(New TField("B", "Tipo_id"), OperadoresFiltros.En, New TConjunto("1, 4"))
 		mQuery3.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
 		mQuery3.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
 		mQuery3.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -94,7 +94,7 @@ Partial Public Class TDespacho
 		mQuery3.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
 		mQuery3.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Igual, New TField("A", "Tipo_id"))
 		mQuery3.Where(New TField("B", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
-		mQuery3.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pDesde))
+		mQuery3.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pDesde))
 		mQuery3.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pHasta))
 		'********************Query para documentos transferidos de dev Histo
 		Dim mQuery4 As New TQuery(_Transaccion.Conexion)
@@ -108,7 +108,7 @@ Partial Public Class TDespacho
 		mQuery4.From(New TFrom("Factura_Encabezado", "B", True))
 		mQuery4.From(mJoin_1)
 		mQuery4.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-		mQuery4.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Dentro, New TConjunto("1, 4"))
+		mQuery4.Where(New TField("B", "Tipo_id"), OperadoresFiltros.En, New TConjunto("1, 4"))
 		mQuery4.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
 		mQuery4.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
 		mQuery4.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -116,11 +116,11 @@ Partial Public Class TDespacho
 		mQuery4.Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
 		mQuery4.Where(New TField("B", "Tipo_id"), OperadoresFiltros.Igual, New TField("A", "Tipo_id"))
 		mQuery4.Where(New TField("B", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
-		mQuery4.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pDesde))
+		mQuery4.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pDesde))
 		mQuery4.Where(New TField("B", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pHasta))
 
 		' Ordering is set only on the last query of the union.
-		mQuery4.OrdenBy(New TField("A", "Factura_id"), TipoOrden.DESC)
+		mQuery4.OrdenBy(New TField("A", "Factura_id"), TipoOrden.Descendente)
 		mSQL.AddSql(mQuery1)
 		mSQL.AddSql(mQuery2)
 		mSQL.AddSql(mQuery3)

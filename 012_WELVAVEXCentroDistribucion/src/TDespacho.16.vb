@@ -50,7 +50,7 @@ Partial Public Class TDespacho
    rs.Where(New TField("A", "Cola_Origen"), Comparacion:=OperadoresFiltros.Igual, New TValue(pCola_Origen))
    rs.AndExits(Exist)
    ' Ascending Consecutivo sends orders to print in queue order.
-   rs.OrdenBy("A", "Consecutivo", TipoOrden.Ascending)
+   rs.OrdenBy("A", "Consecutivo", TipoOrden.Ascendente)
 
    If rs.Open Then
     _Eof = (rs.RowCount <= 0)

@@ -49,7 +49,7 @@ Partial Public Class TDespacho
 
             ' Left join, so headers with no detail lines are still listed, with null Lineas and
             ' bucket columns rather than zero.
-            Dim tJoinDet As New TJoin(TTipoJoin.LeftJoin, Cmd, "DS")
+            Dim tJoinDet As New TJoin(TTipoJoin.Left, Cmd, "DS")
             tJoinDet.Where(New TField("DS", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             tJoinDet.Where(New TField("DS", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "CEDI_Id"))
             tJoinDet.Where(New TField("DS", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
@@ -59,7 +59,7 @@ Partial Public Class TDespacho
 
             ' Left join, so orders with no counting user stay in the list. The IsNull columns
             ' below turn the missing name and login into empty strings.
-            Dim tJoinUsuConteo As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "U", True)
+            Dim tJoinUsuConteo As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
             tJoinUsuConteo.Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Desp_Usuario_Conteo"))
 
 
@@ -95,7 +95,7 @@ Partial Public Class TDespacho
             Sql1.Selected(New TIsNull(New TField("U", "Usuario_Login"), New TValue(""), "Usuario_Login"))
             ' The preparation timestamp is split into a date string and a time string.
             Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.yyyyMMdd, "Desp_Fecha"))
-            Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.HHMM, "Desp_Hora"))
+            Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.HHmmss, "Desp_Hora"))
             Sql1.Selected(New TField("A", "Desp_Fecha_Auditoria"))
             Sql1.Selected(New TField("A", "Desp_Fecha_Aplicado"))
 
@@ -122,9 +122,9 @@ Partial Public Class TDespacho
                 Sql1.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
             End If
             ' pEstados is handed as is to the IN set, and the set takes its format.
-            Sql1.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.IN, New TConjunto(pEstados))
+            Sql1.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.En, New TConjunto(pEstados))
             ' Newest preparation first.
-            Sql1.OrdenBy(New TField("A", "Desp_Fecha_Prepara"), TipoOrden.Desc)
+            Sql1.OrdenBy(New TField("A", "Desp_Fecha_Prepara"), TipoOrden.Descendente)
 
             ' The method returns False both for an empty result and for a failure. Only the empty
             ' case sets _Eof to True.
@@ -193,7 +193,7 @@ Partial Public Class TDespacho
             Cmd.GroupBy("D", "CEDI_Id")
 
 
-            Dim tJoinDet As New TJoin(TTipoJoin.LeftJoin, Cmd, "DS")
+            Dim tJoinDet As New TJoin(TTipoJoin.Left, Cmd, "DS")
             tJoinDet.Where(New TField("DS", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             tJoinDet.Where(New TField("DS", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "CEDI_Id"))
             tJoinDet.Where(New TField("DS", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
@@ -227,7 +227,7 @@ Partial Public Class TDespacho
             Sql1.Selected(New TField("A", "Desp_Usuario_Conteo"))
             Sql1.Selected(New TField("A", "Desp_Fecha_Conteo"))
             Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.yyyyMMdd, "Desp_Fecha"))
-            Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.HHMM, "Desp_Hora"))
+            Sql1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.HHmmss, "Desp_Hora"))
             Sql1.Selected(New TField("A", "Desp_Fecha_Auditoria"))
             Sql1.Selected(New TField("A", "Desp_Fecha_Aplicado"))
 
@@ -250,12 +250,12 @@ Partial Public Class TDespacho
             Sql1.Where(New TField("A", "Desp_Usuario_Conteo"), OperadoresFiltros.Igual, New TValue(pUsuario_Id))
             ' Without pParam the count date is not filtered. With it, both bounds are inclusive.
             If pParam IsNot Nothing Then
-                Sql1.Where(New TField("A", "Desp_Fecha_Conteo"), OperadoresFiltros.Mayor_o_Igual, New TValue(pParam.FechaDesde))
-                Sql1.Where(New TField("A", "Desp_Fecha_Conteo"), OperadoresFiltros.Menor_o_Igual, New TValue(pParam.FechaHasta))
+                Sql1.Where(New TField("A", "Desp_Fecha_Conteo"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+                Sql1.Where(New TField("A", "Desp_Fecha_Conteo"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
             End If
 
-            Sql1.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.IN, New TConjunto(pEstados))
-            Sql1.OrdenBy(New TField("A", "Desp_Fecha_Prepara"), TipoOrden.Desc)
+            Sql1.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.En, New TConjunto(pEstados))
+            Sql1.OrdenBy(New TField("A", "Desp_Fecha_Prepara"), TipoOrden.Descendente)
 
             If Sql1.Open Then
                 If Sql1.RowCount > 0 Then

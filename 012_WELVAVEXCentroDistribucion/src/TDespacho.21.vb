@@ -155,7 +155,7 @@ Partial Public Class TDespacho
                 _Query_Conteo.Where(New TField("", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(1))
                 _Query_Conteo.Where(New TField("", "conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
                 _Query_Conteo.Where(New TField("", "Detalle_Estado"), OperadoresFiltros.Diferente, New TValue("BO"))
-                _Query_Conteo.Where(New TField("", "conteo_id"), OperadoresFiltros.Dentro, New TConjunto(lConteos_id))
+                _Query_Conteo.Where(New TField("", "conteo_id"), OperadoresFiltros.En, New TConjunto(lConteos_id))
                 _Query_Conteo.GroupBy("", "Emp_Id")
                 _Query_Conteo.GroupBy("", "Suc_id")
                 _Query_Conteo.GroupBy("", "Articulo_Id")
@@ -164,11 +164,11 @@ Partial Public Class TDespacho
                 ' This is an inner join on Articulo_Id alone. The subquery is already limited to
                 ' this company, branch and order, so it yields one row per article, and detail
                 ' lines whose article was never counted drop out.
-                Dim j1_1 As New TJoin(TTipoJoin.InnerJoin, _Query_Conteo, "B")
+                Dim j1_1 As New TJoin(TTipoJoin.Inner, _Query_Conteo, "B")
                 j1_1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
                 ' This is a left join, so a line with no Articulo_Info row is still returned with
                 ' null article fields.
-                Dim j1_2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Info", "C", True)
+                Dim j1_2 As New TJoin(TTipoJoin.Left, "Articulo_Info", "C", True)
                 j1_2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 j1_2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 

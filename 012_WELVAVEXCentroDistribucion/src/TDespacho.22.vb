@@ -58,7 +58,7 @@ Partial Public Class TDespacho
                 mDetalleD.Where(New TField("", "Detalle_Estado"), OperadoresFiltros.Diferente, New TValue("BO"))
                 ' Limits the sum to the approved counts collected above. Other counts for the same
                 ' order are left out.
-                mDetalleD.Where(New TField("", "conteo_id"), OperadoresFiltros.Contenida_, New TConjunto(ids_Conteos_Finales))
+                mDetalleD.Where(New TField("", "conteo_id"), OperadoresFiltros.En, New TConjunto(ids_Conteos_Finales))
                 mDetalleD.GroupBy("", "Emp_Id")
                 mDetalleD.GroupBy("", "Suc_id")
                 mDetalleD.GroupBy("", "Articulo_Id")
@@ -67,12 +67,12 @@ Partial Public Class TDespacho
                 ' The inner join is on Articulo_Id alone, so a lot line whose article has no
                 ' counted quantity drops out of the result. The company, branch and order match
                 ' comes from the filters on each side.
-                Dim mDetalleJ As New TJoin(TTipoJoin.InnerJoin, mDetalleD, "B")
+                Dim mDetalleJ As New TJoin(TTipoJoin.Inner, mDetalleD, "B")
                 mDetalleJ.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' The left join keeps a lot line even when Articulo_Info has no row for it; the
                 ' article columns then come back null.
-                Dim mDespacho As New TJoin(TTipoJoin.LeftJoin, "Articulo_Info", "C", True)
+                Dim mDespacho As New TJoin(TTipoJoin.Left, "Articulo_Info", "C", True)
                 mDespacho.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 mDespacho.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 

@@ -87,7 +87,7 @@ Partial Public Class TDespacho
             Dim vSelect As New TQuery(_Transaccion.Conexion)
 
             'Inicio del JOIN, Tabla con el que inicia el Join
-            Dim vJoin As New TJoin(TTipoJoin.LeftJoin, "Articulo_Info", "B", True)
+            Dim vJoin As New TJoin(TTipoJoin.Left, "Articulo_Info", "B", True)
             vJoin.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TField("B", "Emp_Id"))
             vJoin.Where(New TField("A", "Articulo_Id"), TOperador.Igual, New TField("B", "Articulo_Id"))
 

@@ -27,7 +27,7 @@ Partial Public Class TDespacho
             Query.SetValue("Desp_Fecha_Auditoria", New TValue(Now))
             ' pConsecutivos becomes an IN set, so all listed dispatches are updated in one
             ' statement.
-            Query.Where(New TField("Consecutivo"), OperadoresFiltros.otIn, New TConjunto(pConsecutivos))
+            Query.Where(New TField("Consecutivo"), OperadoresFiltros.En, New TConjunto(pConsecutivos))
             If Not Query.Execute Then
                 Return Query.MSG_Error
             End If
@@ -51,7 +51,7 @@ Partial Public Class TDespacho
             Query.Table = "Inv_Despacho_Encabezado"
             Query.SetValue("Desp_Usuario_Conteo", New TValue(pUsuario_Id))
             Query.SetValue("Desp_Fecha_Conteo", New TValue(Now))
-            Query.Where(New TField("Consecutivo"), OperadoresFiltros.otIn, New TConjunto(pConsecutivos))
+            Query.Where(New TField("Consecutivo"), OperadoresFiltros.En, New TConjunto(pConsecutivos))
             If Not Query.Execute Then
                 Return Query.MSG_Error
             End If
@@ -76,10 +76,10 @@ Partial Public Class TDespacho
 
             ' No SubPedido_Id filter here, so every sub-order row of the order gets the same
             ' comment and flag.
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Suc_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("Cedi_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.CEDI_Id))
-            Query.Where(New TField("Pedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Pedido_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Query.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
 
             If Not Query.Execute Then
                 Return Query.MSG_Error
@@ -103,11 +103,11 @@ Partial Public Class TDespacho
             Query.SetValue("Desp_Impreso", New TValue(True))
             Query.SetValue("Desp_Impreso_Fecha", New TValue(Now))
 
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("Suc_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("Cedi_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.CEDI_Id))
-            Query.Where(New TField("Pedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Pedido_Id))
-            Query.Where(New TField("SubPedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.SubPedido_Id))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Query.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Query.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
 
             If Not Query.Execute Then
                 Return Query.MSG_Error
@@ -136,11 +136,11 @@ Partial Public Class TDespacho
             ' The parameters carry no names, so their order must match the procedure's: Emp,
             ' CEDI, Suc, Pedido, SubPedido. CEDI comes before Suc here, unlike the filters
             ' elsewhere.
-            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Entrada)
-            sp.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.Entrada)
+            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.Input)
 
             If Not sp.Execute Then
                 Metodos.Save_Msg(Me, sp.MSG_Error, "Imprimir")
@@ -178,7 +178,7 @@ Partial Public Class TDespacho
             ' Joins branch id and name with " - ". For example, Suc_Id 3 and name "Centro"
             ' give "3 - Centro".
             Query.Selected(New TConcat("B", "Suc_Id", "B", "Suc_Nombre", "Sucursal", " - "))
-            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.dd_MM_yyyy, "Fecha"))
+            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.ddMMYYYY, "Fecha"))
             Query.Selected(New TField("A", "Desp_Comentario", "Comentario"))
             Query.Selected(New TField("A", "Desp_Estado", "Estado"))
             Query.Selected(New TField("A", "Desp_Original_Lineas", "Lineas"))
@@ -187,14 +187,14 @@ Partial Public Class TDespacho
             Query.Selected(New TField("A", "Bodega_CEDI"))
             Query.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
             Query.From(New TFrom("Sucursal", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.CEDI_Id))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Pedido_Id))
-            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.SubPedido_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
             ' These two conditions join each header to its branch by company and branch.
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.otIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.otIgual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
             If Not Query.Open Then
                 Throw New Exception(Query.MSG_Error)
@@ -244,7 +244,7 @@ Partial Public Class TDespacho
 
             Query.Selected(New TField("B", "Suc_Id"))
             Query.Selected(New TConcat("B", "Suc_Id", "B", "Suc_Nombre", "Sucursal", " - "))
-            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.dd_MM_yyyy, "Fecha"))
+            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.ddMMYYYY, "Fecha"))
             Query.Selected(New TField("A", "Desp_Comentario", "Comentario"))
             Query.Selected(New TField("A", "Desp_Estado", "Estado"))
             Query.Selected(New TField("A", "Desp_Original_Lineas", "Lineas"))
@@ -252,13 +252,13 @@ Partial Public Class TDespacho
             Query.Selected(New TField("A", "Desp_Transporte_Fecha", "Fecha_Transporte"))
             Query.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
             Query.From(New TFrom("Sucursal", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.CEDI_Id))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Pedido_Id))
-            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.SubPedido_Id))
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.otIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.otIgual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
             If Query.Open Then
                 Clear()
@@ -299,7 +299,7 @@ Partial Public Class TDespacho
 
             Query.Selected(New TField("B", "Suc_Id"))
             Query.Selected(New TConcat("B", "Suc_Id", "B", "Suc_Nombre", "Sucursal", " - "))
-            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.dd_MM_yyyy, "Fecha"))
+            Query.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.ddMMYYYY, "Fecha"))
             Query.Selected(New TField("A", "Desp_Comentario", "Comentario"))
             Query.Selected(New TField("A", "Desp_Estado", "Estado"))
             Query.Selected(New TField("A", "Desp_Original_Lineas", "Lineas"))
@@ -308,13 +308,13 @@ Partial Public Class TDespacho
             Query.Selected(New TField("A", "Bodega_CEDI"))
             Query.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
             Query.From(New TFrom("Sucursal", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.CEDI_Id))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.Pedido_Id))
-            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.otIgual, New TValue(_Cols.SubPedido_Id))
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.otIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.otIgual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Query.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
             If Query.Open Then
                 Clear()

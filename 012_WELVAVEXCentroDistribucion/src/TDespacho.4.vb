@@ -77,15 +77,15 @@ Partial Public Class TDespacho
             _SpName.SpName = "INV_Despacho_SubPed_Aplicar"
 
             _SpName.ResultData = True
-            _SpName.Param(New AccesoDatos.TValue(_Cols.Emp_Id), AccesoDatos.TTipoParamSP.Entrada)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.Emp_Id), AccesoDatos.TTipoParamSP.Input)
 
-            _SpName.Param(New AccesoDatos.TValue(_Cols.CEDI_Id), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(_Cols.Suc_Id), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(_Cols.Pedido_Id), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(_Cols.SubPedido_Id), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(_Cols.Usuario_Aplica), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(pSubDocNC), AccesoDatos.TTipoParamSP.Entrada)
-            _SpName.Param(New AccesoDatos.TValue(_Guid), AccesoDatos.TTipoParamSP.Entrada)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.CEDI_Id), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.Suc_Id), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.Pedido_Id), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.SubPedido_Id), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(_Cols.Usuario_Aplica), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(pSubDocNC), AccesoDatos.TTipoParamSP.Input)
+            _SpName.Param(New AccesoDatos.TValue(_Guid), AccesoDatos.TTipoParamSP.Input)
 
             If _SpName.Execute = False Then
 
@@ -209,7 +209,7 @@ Partial Public Class TDespacho
 
             _Qr.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pArticulo_Id))
             ' Only lines with an audited quantity above zero count as present in the dispatch.
-            _Qr.Where(New AccesoDatos.TField("A", "Detalle_Cantidad_Auditada"), AccesoDatos.OperadoresFiltros.MayorQue, New AccesoDatos.TValue(0))
+            _Qr.Where(New AccesoDatos.TField("A", "Detalle_Cantidad_Auditada"), AccesoDatos.OperadoresFiltros.Mayor, New AccesoDatos.TValue(0))
 
             ' These two conditions join the article info to the detail line by company and
             ' article.
@@ -283,14 +283,14 @@ Partial Public Class TDespacho
 
             ' Left join to the receipt history; together with Boleta_Id IS NULL below it keeps
             ' only dispatches that have no receipt slip yet.
-            Dim _BuscaBoleta As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Boleta_Cedi_Encabezado_Hist", "C", True)
+            Dim _BuscaBoleta As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Boleta_Cedi_Encabezado_Hist", "C", True)
             _BuscaBoleta.Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
             _BuscaBoleta.Where(New AccesoDatos.TField("C", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Suc_Id"))
             _BuscaBoleta.Where(New AccesoDatos.TField("C", "Cedi_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Cedi_Id"))
             _BuscaBoleta.Where(New AccesoDatos.TField("C", "Pedido_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Pedido_Id"))
             _BuscaBoleta.Where(New AccesoDatos.TField("C", "Subpedido_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Subpedido_Id"))
 
-            Dim _BuscarEL As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Sugerido_Monitor_Distribucion", "D", True)
+            Dim _BuscarEL As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Sugerido_Monitor_Distribucion", "D", True)
             _BuscarEL.Where(New AccesoDatos.TField("D", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
             _BuscarEL.Where(New AccesoDatos.TField("D", "Cedi_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Cedi_Id"))
             _BuscarEL.Where(New AccesoDatos.TField("D", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Suc_Id"))
@@ -305,7 +305,7 @@ Partial Public Class TDespacho
             _Qr.Selected(New AccesoDatos.TConcat("A", "Cedi_Id", "B", "Suc_Nombre", "Cedi", " - "))
             _Qr.Selected(New AccesoDatos.TField("A", "Desp_Despachado_Lineas", "Líneas"))
             _Qr.Selected(New AccesoDatos.TField("A", "Desp_Despachado_Cantidad", "Cantidad"))
-            _Qr.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.FormatoFechas.NoAplicaSeparador, "Fecha"))
+            _Qr.Selected(New AccesoDatos.TDateTOString(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.FormatoFechas.YYYYMMdd, "Fecha"))
             _Qr.Selected(New AccesoDatos.TField("A", "Desp_Comentario", "Desp_Comentario"))
             _Qr.Selected(New AccesoDatos.TField("A", "Prov_Distribuye", "Prov_Distribuye"))
 
@@ -318,12 +318,12 @@ Partial Public Class TDespacho
             _Qr.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Me._Cols.Emp_Id))
             _Qr.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Me._Cols.Suc_Id))
             ' Only dispatches in states AP, RU, EN or PD and of the normal order type are listed.
-            _Qr.Where(New AccesoDatos.TField("A", "Desp_Estado"), AccesoDatos.OperadoresFiltros.IN, New AccesoDatos.TConjunto("'AP','RU','EN','PD'"))
+            _Qr.Where(New AccesoDatos.TField("A", "Desp_Estado"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto("'AP','RU','EN','PD'"))
             _Qr.Where(New AccesoDatos.TField("A", "Desp_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(AccesoTablas.Tipo_Pedido.Normal))
-            _Qr.Where(New AccesoDatos.TField("C", "Boleta_Id"), AccesoDatos.OperadoresFiltros.IsNull, Nothing)
+            _Qr.Where(New AccesoDatos.TField("C", "Boleta_Id"), AccesoDatos.OperadoresFiltros.Es_Nulo, Nothing)
             ' Both date bounds are inclusive.
-            _Qr.Where(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.OperadoresFiltros.MayorIgualQue, New AccesoDatos.TValue(pFecha_Inicial))
-            _Qr.Where(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.OperadoresFiltros.MenorIgualQue, New AccesoDatos.TValue(pFecha_Final))
+            _Qr.Where(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(pFecha_Inicial))
+            _Qr.Where(New AccesoDatos.TField("A", "Desp_Fecha_Transporte"), AccesoDatos.OperadoresFiltros.MenorOIgual, New AccesoDatos.TValue(pFecha_Final))
 
             _Qr.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
             ' The branch table is joined on the center id, so the Cedi column shows the center's
@@ -331,7 +331,7 @@ Partial Public Class TDespacho
             _Qr.Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "CEDI_Id"))
 
             ' Keeps dispatches whose branch entry slip in the monitor is absent or zero.
-            _Qr.WhereOR(New AccesoDatos.TField("D", "Boleta_id_Suc_Entrada"), AccesoDatos.OperadoresFiltros.IsNull, Nothing)
+            _Qr.WhereOR(New AccesoDatos.TField("D", "Boleta_id_Suc_Entrada"), AccesoDatos.OperadoresFiltros.Es_Nulo, Nothing)
             _Qr.WhereOR(New AccesoDatos.TField("D", "Boleta_id_Suc_Entrada"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(0))
 
             ' A chain id of 0 means no chain filter.

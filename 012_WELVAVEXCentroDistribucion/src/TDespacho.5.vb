@@ -145,10 +145,10 @@ Partial Public Class TDespacho
             Select Case Param.Estado
                 Case "PR"
                     Q1.Selected(New TField("A", "Desp_Original_Cantidad", "Cantidad"))
-                    Q1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.ConHoras, "Fecha"))
+                    Q1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Prepara"), FormatoFechas.YYYYMMddHHmmss, "Fecha"))
                 Case _Desp_Estado_Auditado
                     Q1.Selected(New TField("A", "Desp_Despachado_Cantidad", "Cantidad"))
-                    Q1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Auditoria"), FormatoFechas.ConHoras, "Fecha"))
+                    Q1.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Auditoria"), FormatoFechas.YYYYMMddHHmmss, "Fecha"))
             End Select
 
             Q1.From(New TFrom("Inv_Despacho_Encabezado", "A", True))

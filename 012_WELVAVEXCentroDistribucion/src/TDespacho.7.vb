@@ -65,7 +65,7 @@ Partial Public Class TDespacho
                     stInsert.Into("Cola_Fecha", New TValue(Now))
                     ' Cola_Cantidad is the ordered quantity times -1, so committed stock drops
                     ' by what was ordered: a line of 10 units queues -10.
-                    stInsert.Into("Cola_Cantidad", New TExpOperation(New TField("A", "Detalle_Cantidad_Pedida"), OperacionExp.Multiplicacion, New TValue("-1")))
+                    stInsert.Into("Cola_Cantidad", New TExpOperation(New TField("A", "Detalle_Cantidad_Pedida"), OperacionExp.Mult, New TValue("-1")))
                     stInsert.Into("Documento_Tipo", New TValue("NOF"))
                     stInsert.Into("Documento_Id", New TValue(Me._Cols.Pedido_Id))
                     stInsert.From(New TFrom("INV_Despacho_Detalle", "A", True))
@@ -75,8 +75,8 @@ Partial Public Class TDespacho
                     stInsert.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Pedido_Id))
                     ' Only detail lines with SubPedido_Id and Detalle_Id above zero are
                     ' queued; rows with zero ids are left out.
-                    stInsert.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.MayorQue, New TValue(0))
-                    stInsert.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.MayorQue, New TValue(0))
+                    stInsert.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Mayor, New TValue(0))
+                    stInsert.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.Mayor, New TValue(0))
                     If Not stInsert.Execute() Then
                         Throw New Exception(stInsert.MSG_Error)
                     End If
@@ -170,7 +170,7 @@ Partial Public Class TDespacho
             stQuery.Selected(New TField("A", "Desp_Estado", "Estado"))
             stQuery.Selected(New TField("A", "Desp_Despachado_Lineas", "Lineas"))
             stQuery.Selected(New TField("A", "Desp_Despachado_Cantidad", "Cantidad"))
-            stQuery.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Aplicado"), FormatoFechas.DD_MM_AAAA, "Fecha"))
+            stQuery.Selected(New TDateTOString(New TField("A", "Desp_Fecha_Aplicado"), FormatoFechas.ddMMYYYY, "Fecha"))
             stQuery.Selected(New TField("R", "Ruta_Orden", "Orden"))
             stQuery.Selected(New TField("C", "Cliente_Id", "Cliente_Id"))
             stQuery.Selected(New TField("A", "Desp_Comentario", "Comentario"))

@@ -34,12 +34,12 @@ Partial Public Class TDespacho
                 _Qy_As.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
 
                 ' Both bounds are inclusive and compare full date-time values.
-                _Qy_As.Where(New TField("A", "Desp_Fecha_Auditoria"), OperadoresFiltros.opMayorIgual, New TValue(pFecha_Inicial))
-                _Qy_As.Where(New TField("A", "Desp_Fecha_Auditoria"), OperadoresFiltros.opMenorIgual, New TValue(pFecha_Final))
-                _Qy_As.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _Qy_As.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                _Qy_As.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CEDI_Id))
-                _Qy_As.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.opIgual, New TValue(_Desp_Estado_Auditado))
+                _Qy_As.Where(New TField("A", "Desp_Fecha_Auditoria"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+                _Qy_As.Where(New TField("A", "Desp_Fecha_Auditoria"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
+                _Qy_As.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _Qy_As.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                _Qy_As.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+                _Qy_As.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.Igual, New TValue(_Desp_Estado_Auditado))
 
             End If
 
@@ -53,12 +53,12 @@ Partial Public Class TDespacho
 
                 _Qy_Pro.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
 
-                _Qy_Pro.Where(New TField("A", "Desp_Fecha_Prepara"), OperadoresFiltros.opMayorIgual, New TValue(pFecha_Inicial))
-                _Qy_Pro.Where(New TField("A", "Desp_Fecha_Prepara"), OperadoresFiltros.opMenorIgual, New TValue(pFecha_Final))
-                _Qy_Pro.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _Qy_Pro.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                _Qy_Pro.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CEDI_Id))
-                _Qy_Pro.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.opIgual, New TValue("PR"))
+                _Qy_Pro.Where(New TField("A", "Desp_Fecha_Prepara"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+                _Qy_Pro.Where(New TField("A", "Desp_Fecha_Prepara"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
+                _Qy_Pro.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _Qy_Pro.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                _Qy_Pro.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+                _Qy_Pro.Where(New TField("A", "Desp_Estado"), OperadoresFiltros.Igual, New TValue("PR"))
 
             End If
             ' An Estado other than "AU", "PR" or "TO" matches no case. The function then returns
@@ -141,18 +141,18 @@ Partial Public Class TDespacho
 
             _Qy_SubPendientes.From(New TFrom("Inv_Despacho_Encabezado", True))
 
-            _Qy_SubPendientes.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-            _Qy_SubPendientes.Where(New TField("CEDI_id"), OperadoresFiltros.opIgual, New TValue(pCedi_id))
+            _Qy_SubPendientes.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Qy_SubPendientes.Where(New TField("CEDI_id"), OperadoresFiltros.Igual, New TValue(pCedi_id))
             ' Desp_Tipo 3 is taken only when invoiced directly, invoiced, unprinted and not
             ' commented "Picking list". The second query takes every other Desp_Tipo once it is
             ' unprinted. In SQL a NULL Desp_Tipo or Desp_Comentario fails these comparisons, so
             ' such rows appear in neither query.
-            _Qy_SubPendientes.Where(New TField("Desp_Tipo"), OperadoresFiltros.opIgual, New TValue(3))
+            _Qy_SubPendientes.Where(New TField("Desp_Tipo"), OperadoresFiltros.Igual, New TValue(3))
 
-            _Qy_SubPendientes.Where(New TField("Desp_Impreso"), OperadoresFiltros.opIgual, New TValue(False))
-            _Qy_SubPendientes.Where(New TField("Desp_Factura_Directo"), OperadoresFiltros.opIgual, New TValue(True))
-            _Qy_SubPendientes.Where(New TField("Desp_Facturado"), OperadoresFiltros.opIgual, New TValue(True))
-            _Qy_SubPendientes.Where(New TField("Desp_Comentario"), OperadoresFiltros.opDiferente, New TValue("Picking list"))
+            _Qy_SubPendientes.Where(New TField("Desp_Impreso"), OperadoresFiltros.Igual, New TValue(False))
+            _Qy_SubPendientes.Where(New TField("Desp_Factura_Directo"), OperadoresFiltros.Igual, New TValue(True))
+            _Qy_SubPendientes.Where(New TField("Desp_Facturado"), OperadoresFiltros.Igual, New TValue(True))
+            _Qy_SubPendientes.Where(New TField("Desp_Comentario"), OperadoresFiltros.Diferente, New TValue("Picking list"))
 
 
             Dim _Qy_SubAImprimirAuto As New TQuery(_Transaccion.Conexion)
@@ -165,10 +165,10 @@ Partial Public Class TDespacho
 
             _Qy_SubAImprimirAuto.From(New TFrom("Inv_Despacho_Encabezado", True))
 
-            _Qy_SubAImprimirAuto.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-            _Qy_SubAImprimirAuto.Where(New TField("CEDI_id"), OperadoresFiltros.opIgual, New TValue(pCedi_id))
-            _Qy_SubAImprimirAuto.Where(New TField("Desp_Tipo"), OperadoresFiltros.opDiferente, New TValue(3))
-            _Qy_SubAImprimirAuto.Where(New TField("Desp_Impreso"), OperadoresFiltros.opIgual, New TValue(False))
+            _Qy_SubAImprimirAuto.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            _Qy_SubAImprimirAuto.Where(New TField("CEDI_id"), OperadoresFiltros.Igual, New TValue(pCedi_id))
+            _Qy_SubAImprimirAuto.Where(New TField("Desp_Tipo"), OperadoresFiltros.Diferente, New TValue(3))
+            _Qy_SubAImprimirAuto.Where(New TField("Desp_Impreso"), OperadoresFiltros.Igual, New TValue(False))
 
 
             _Qy_SubAImprimirAuto.OrdenBy(New TField("Suc_Id"), TipoOrden.Ascendente)
@@ -193,12 +193,12 @@ Partial Public Class TDespacho
                         _Qy_Det.SpName = "INV_Despacho_IMP_CEDI"
                         ' Parameters reach INV_Despacho_IMP_CEDI in this order: company, CEDI,
                         ' branch, order, sub-order, printer.
-                        _Qy_Det.Param(New TValue(_SupPedidoActual("Emp_id")), TTipoParamSP.Entrada)
-                        _Qy_Det.Param(New TValue(_SupPedidoActual("Cedi_id")), TTipoParamSP.Entrada)
-                        _Qy_Det.Param(New TValue(_SupPedidoActual("Suc_Id")), TTipoParamSP.Entrada)
-                        _Qy_Det.Param(New TValue(_SupPedidoActual("Pedido_Id")), TTipoParamSP.Entrada)
-                        _Qy_Det.Param(New TValue(_SupPedidoActual("Subpedido_Id")), TTipoParamSP.Entrada)
-                        _Qy_Det.Param(New TValue(pImpresor_id), TTipoParamSP.Entrada)
+                        _Qy_Det.Param(New TValue(_SupPedidoActual("Emp_id")), TTipoParamSP.Input)
+                        _Qy_Det.Param(New TValue(_SupPedidoActual("Cedi_id")), TTipoParamSP.Input)
+                        _Qy_Det.Param(New TValue(_SupPedidoActual("Suc_Id")), TTipoParamSP.Input)
+                        _Qy_Det.Param(New TValue(_SupPedidoActual("Pedido_Id")), TTipoParamSP.Input)
+                        _Qy_Det.Param(New TValue(_SupPedidoActual("Subpedido_Id")), TTipoParamSP.Input)
+                        _Qy_Det.Param(New TValue(pImpresor_id), TTipoParamSP.Input)
 
                         ' A failed detail call is logged and skipped and the loop goes on, so the
                         ' method can return True while _MsgError holds this message.
@@ -226,16 +226,16 @@ Partial Public Class TDespacho
 
                                 ' The match is on order, not sub-order, so every sub-order of the
                                 ' same order gets the queue data of the first matching row.
-                                _Qy_SubAImprimir.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_SupPedidoActual("Emp_id")))
-                                _Qy_SubAImprimir.Where(New TField("A", "CEDI_id"), OperadoresFiltros.opIgual, New TValue(_SupPedidoActual("Cedi_id")))
-                                _Qy_SubAImprimir.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_SupPedidoActual("Suc_Id")))
-                                _Qy_SubAImprimir.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.opIgual, New TValue(_SupPedidoActual("Pedido_Id")))
-                                _Qy_SubAImprimir.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TField("B", "Emp_id"))
-                                _Qy_SubAImprimir.Where(New TField("A", "CEDI_id"), OperadoresFiltros.opIgual, New TField("B", "CEDI_id"))
-                                _Qy_SubAImprimir.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TField("B", "Suc_Id"))
-                                _Qy_SubAImprimir.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.opIgual, New TField("B", "Pedido_Id"))
-                                _Qy_SubAImprimir.Where(New TField("A", "PreFactura_id"), OperadoresFiltros.opIgual, New TField("B", "PreFactura_id"))
-                                _Qy_SubAImprimir.Where(New TField("A", "Cola_TipoDoc"), OperadoresFiltros.opIgual, New TField("B", "Cola_TipoDoc"))
+                                _Qy_SubAImprimir.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_SupPedidoActual("Emp_id")))
+                                _Qy_SubAImprimir.Where(New TField("A", "CEDI_id"), OperadoresFiltros.Igual, New TValue(_SupPedidoActual("Cedi_id")))
+                                _Qy_SubAImprimir.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_SupPedidoActual("Suc_Id")))
+                                _Qy_SubAImprimir.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_SupPedidoActual("Pedido_Id")))
+                                _Qy_SubAImprimir.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+                                _Qy_SubAImprimir.Where(New TField("A", "CEDI_id"), OperadoresFiltros.Igual, New TField("B", "CEDI_id"))
+                                _Qy_SubAImprimir.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                                _Qy_SubAImprimir.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
+                                _Qy_SubAImprimir.Where(New TField("A", "PreFactura_id"), OperadoresFiltros.Igual, New TField("B", "PreFactura_id"))
+                                _Qy_SubAImprimir.Where(New TField("A", "Cola_TipoDoc"), OperadoresFiltros.Igual, New TField("B", "Cola_TipoDoc"))
                                 Dim RegSub As TRegDespacho
                                 If _Qy_SubAImprimir.Open Then
                                     If _Qy_SubAImprimir.RowCount > 0 Then

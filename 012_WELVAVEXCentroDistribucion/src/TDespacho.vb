@@ -349,15 +349,15 @@ Partial Public Class TDespacho
 
             ' Parameters are positional. Their order here must match the stored procedure's
             ' parameter list exactly.
-            OrsList.Param(New TValue(Param.Empresa), TTipoParamSP.Entrada)
-            OrsList.Param(New TValue(Param.CEDI), TTipoParamSP.Entrada)
+            OrsList.Param(New TValue(Param.Empresa), TTipoParamSP.Input)
+            OrsList.Param(New TValue(Param.CEDI), TTipoParamSP.Input)
             ' .Date drops the time of day, so a FechaHasta of 17:30 on a given day is sent as
             ' midnight of that day. Any end-of-day handling is up to the stored procedure.
-            OrsList.Param(New TValue(Param.FechaDesde.Date), TTipoParamSP.Entrada)
-            OrsList.Param(New TValue(Param.FechaHasta.Date), TTipoParamSP.Entrada)
-            OrsList.Param(New TValue(Param.Estado), TTipoParamSP.Entrada)
-            OrsList.Param(New TValue(Param.Cliente), TTipoParamSP.Entrada)
-            OrsList.Param(New TValue(Param.Usuario), TTipoParamSP.Entrada)
+            OrsList.Param(New TValue(Param.FechaDesde.Date), TTipoParamSP.Input)
+            OrsList.Param(New TValue(Param.FechaHasta.Date), TTipoParamSP.Input)
+            OrsList.Param(New TValue(Param.Estado), TTipoParamSP.Input)
+            OrsList.Param(New TValue(Param.Cliente), TTipoParamSP.Input)
+            OrsList.Param(New TValue(Param.Usuario), TTipoParamSP.Input)
 
             If Not OrsList.Execute Then
                 Metodos.Save_Msg(Me, "Lista monitor", OrsList.MSG_Error)

@@ -332,11 +332,11 @@ Public Class TDespachoTiempo
 
                                 mSpFinEstado.SpName = "INV_Despacho_Fin_Estado"
 
-                                mSpFinEstado.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.ENTRADA_SALIDA)
-                                mSpFinEstado.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.ENTRADA_SALIDA)
-                                mSpFinEstado.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.ENTRADA_SALIDA)
-                                mSpFinEstado.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.ENTRADA_SALIDA)
-                                mSpFinEstado.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.ENTRADA_SALIDA)
+                                mSpFinEstado.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Output)
+                                mSpFinEstado.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Output)
+                                mSpFinEstado.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Output)
+                                mSpFinEstado.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Output)
+                                mSpFinEstado.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.Output)
 
                                 If Not mSpFinEstado.Execute Then
                                     Return mSpFinEstado.MSG_Error
@@ -460,11 +460,11 @@ Public Class TDespachoTiempo
 
                         mSpFinEstado.SpName = "INV_Despacho_Fin_Estado"
 
-                        mSpFinEstado.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.ENTRADA_SALIDA)
-                        mSpFinEstado.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.ENTRADA_SALIDA)
-                        mSpFinEstado.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.ENTRADA_SALIDA)
-                        mSpFinEstado.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.ENTRADA_SALIDA)
-                        mSpFinEstado.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.ENTRADA_SALIDA)
+                        mSpFinEstado.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Output)
+                        mSpFinEstado.Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Output)
+                        mSpFinEstado.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Output)
+                        mSpFinEstado.Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Output)
+                        mSpFinEstado.Param(New TValue(_Cols.SubPedido_Id), TTipoParamSP.Output)
 
                         If Not mSpFinEstado.Execute Then
                             Return mSpFinEstado.MSG_Error

@@ -260,10 +260,10 @@ Partial Public Class TDistribucion
         Try
             Dim SP_Dist_Suc_Aplicar As New TStoreProcedure(_Transaccion.Conexion)
             SP_Dist_Suc_Aplicar.SpName = "Inv_Distribucion_Aplicar"
-            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Entrada)
-            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Dist_id), TTipoParamSP.Entrada)
-            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Entrada)
+            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Dist_id), TTipoParamSP.Input)
+            SP_Dist_Suc_Aplicar.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
             If SP_Dist_Suc_Aplicar.Execute Then
                 Aplicar_Dist_Suc = True
             Else

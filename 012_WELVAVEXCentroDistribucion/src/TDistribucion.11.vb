@@ -163,12 +163,12 @@ Partial Public Class TDistribucion
             ' The stored procedure takes its parameters by position, so the order below must
             ' stay as is.
             _CStoreProcedure.SpName = "Inv_Prefactura_Facturar"
-            _CStoreProcedure.Param(New TValue(_Cols.Emp_id), TTipoParamSP.tpInput)
-            _CStoreProcedure.Param(New TValue(_Cols.Suc_id), TTipoParamSP.tpInput)
-            _CStoreProcedure.Param(New TValue(pBodega_Id), TTipoParamSP.tpInput)
-            _CStoreProcedure.Param(New TValue(pPrefactura_Id), TTipoParamSP.tpInput)
-            _CStoreProcedure.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.tpInput)
-            _CStoreProcedure.Param(New TValue(pTipo_Cambio), TTipoParamSP.tpInput)
+            _CStoreProcedure.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            _CStoreProcedure.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            _CStoreProcedure.Param(New TValue(pBodega_Id), TTipoParamSP.Input)
+            _CStoreProcedure.Param(New TValue(pPrefactura_Id), TTipoParamSP.Input)
+            _CStoreProcedure.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
+            _CStoreProcedure.Param(New TValue(pTipo_Cambio), TTipoParamSP.Input)
 
             If Not _CStoreProcedure.Execute Then
                 Metodos.Save_Msg(Me, _CStoreProcedure.MSG_Error, "Realizar_Factura")
@@ -523,8 +523,8 @@ Partial Public Class TDistribucion
                 ' Pending quantity is Cantidad minus Bonificado, and only positive pending
                 ' lines are returned, sorted by branch then article.
                 _oQuery.Where(New TExpOperation(New TField("A", "Cantidad"), OperacionExp.Resta, New TField("A", "Bonificado")), OperadoresFiltros.Mayor, New TValue(0))
-                _oQuery.OrdenBy("A", "Suc_Id", TipoOrden.ASC)
-                _oQuery.OrdenBy("A", "Articulo_Id", TipoOrden.ASC)
+                _oQuery.OrdenBy("A", "Suc_Id", TipoOrden.Ascendente)
+                _oQuery.OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)
                 If _oQuery.Open Then
                     _oQuery.Data.TableName = "Sugerido"
                     Return _oQuery.Data

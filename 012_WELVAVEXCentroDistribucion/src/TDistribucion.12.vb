@@ -36,9 +36,9 @@ Partial Public Class TDistribucion
                 mSp.ResultData = True
                 mSp.SpName = "Inv_Calculo_Exterior_Distribucion"
 
-                mSp.Param(New TValue(pParam.Empresa), TTipoParamSP.Normal)
-                mSp.Param(New TValue(pParam.Sucursal), TTipoParamSP.Normal)
-                mSp.Param(New TValue(pCalculo_Id), TTipoParamSP.Normal)
+                mSp.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+                mSp.Param(New TValue(pParam.Sucursal), TTipoParamSP.Input)
+                mSp.Param(New TValue(pCalculo_Id), TTipoParamSP.Input)
 
                 If mSp.Execute Then
                     mSp.Data.TableName = "Sugerido"
@@ -226,7 +226,7 @@ Partial Public Class TDistribucion
             mSQL.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             mSQL.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pParam.BodegaCEDI))
 
-            mSQL.OrdenBy("A", "Articulo_Nombre", TipoOrden.Asc)
+            mSQL.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If mSQL.Open Then
                 mSQL.Data.TableName = "Articulos"
@@ -291,8 +291,8 @@ Partial Public Class TDistribucion
             mSQL.GroupBy("S", "Suc_Nombre")
             mSQL.GroupBy("AxC", "Articulo_Id")
 
-            mSQL.OrdenBy(New TField("AxC", "Articulo_Id"), TipoOrden.Asc)
-            mSQL.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Asc)
+            mSQL.OrdenBy(New TField("AxC", "Articulo_Id"), TipoOrden.Ascendente)
+            mSQL.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
 
             If mSQL.Open Then
                 mSQL.Data.TableName = "Sucursales"

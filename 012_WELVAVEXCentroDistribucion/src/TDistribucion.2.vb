@@ -87,7 +87,7 @@ Partial Public Class TDistribucion
             ' A null code is stored as '' together with its message, so no row carries a NULL
             ' code past this step.
             Upd_BlancosNulos.SetValue("Articulo_Id", New TValue(""))
-            Upd_BlancosNulos.Where(New TField("Articulo_Id"), OperadoresFiltros.oIn, New TValue("NULL"))
+            Upd_BlancosNulos.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TValue("NULL"))
 
             If Not Upd_BlancosNulos.Execute() Then
                 Throw New Exception(Upd_BlancosNulos.MSG_Error)
@@ -99,10 +99,10 @@ Partial Public Class TDistribucion
 
             Upd_Blancos.Table = NombreTablaTemporal
             Upd_Blancos.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TValue(" debe indicar el artículo."), " "), " "))
-            Upd_Blancos.Where(New TField("Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Upd_Blancos.Where(New TField("Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             ' Rows already flagged as null carry the same message, so they are skipped instead
             ' of being rewritten.
-            Upd_Blancos.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Upd_Blancos.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             If Not Upd_Blancos.Execute() Then
                 Throw New Exception(Upd_Blancos.MSG_Error)
             End If
@@ -112,17 +112,17 @@ Partial Public Class TDistribucion
             Upd_TamanoArticulo.Table = NombreTablaTemporal
             Upd_TamanoArticulo.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("Articulo_Id"), New TValue(" excede los 25 caracteres."), " "), " "), " "), " "))
             ' Len ignores trailing spaces, so padding alone does not trigger this check.
-            Upd_TamanoArticulo.Where(New TField("Len(Articulo_Id)"), WELVAVEX.AccesoDatos.OperadoresFiltros.oMayor, New TValue(25))
-            Upd_TamanoArticulo.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Upd_TamanoArticulo.Where(New TField("Len(Articulo_Id)"), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor, New TValue(25))
+            Upd_TamanoArticulo.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             If Not Upd_TamanoArticulo.Execute() Then
                 Throw New Exception(Upd_TamanoArticulo.MSG_Error)
             End If
             Upd_TamanoArticulo = Nothing
 
-            tableArtToArtEquiv = New TJoin(TTipoJoin.JoinInner, "Articulo_Equivalente", "AE", True)
+            tableArtToArtEquiv = New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "AE", True)
 
-            tableArtToArtEquiv.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AE", "Emp_Id"))
-            tableArtToArtEquiv.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AE", "Equivalente_Id"))
+            tableArtToArtEquiv.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AE", "Emp_Id"))
+            tableArtToArtEquiv.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AE", "Equivalente_Id"))
 
 
             Dim Update_Articulo_Id_Si_Es_Equivalente As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
@@ -135,7 +135,7 @@ Partial Public Class TDistribucion
             Update_Articulo_Id_Si_Es_Equivalente.SetValue("Articulo_Id", New TField("AE", "Articulo_Id"))
             Update_Articulo_Id_Si_Es_Equivalente.From(New TFrom(NombreTablaTemporal, "A", True))
             Update_Articulo_Id_Si_Es_Equivalente.From(tableArtToArtEquiv)
-            Update_Articulo_Id_Si_Es_Equivalente.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Update_Articulo_Id_Si_Es_Equivalente.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             If Not Update_Articulo_Id_Si_Es_Equivalente.Execute() Then
                 Throw New Exception(Update_Articulo_Id_Si_Es_Equivalente.MSG_Error)
             End If
@@ -153,11 +153,11 @@ Partial Public Class TDistribucion
             Upd_Duplicados.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" ó su equivalente se encuentra mas de una vez en el archivo."), " "), " "), " "), " "))
             Upd_Duplicados.From(New TFrom(NombreTablaTemporal, "A", True))
             Upd_Duplicados.From(New TFrom(queryDuplicados, "TMP"))
-            Upd_Duplicados.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Upd_Duplicados.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             ' Every row holding a repeated code is flagged, not just the later ones. Code X on
             ' rows 3 and 7 gives both rows the message, unless one of them already has an
             ' error. The subquery counts every row, including rows already flagged.
-            Upd_Duplicados.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("TMP", "Articulo_Id"))
+            Upd_Duplicados.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
             If Not Upd_Duplicados.Execute() Then
                 Throw New Exception(Upd_Duplicados.MSG_Error)
             End If
@@ -166,19 +166,19 @@ Partial Public Class TDistribucion
 
 
             'Verifica el articulo si existe en tabla Articulo
-            tableJoin = New TJoin(TTipoJoin.JoinLeft, "Articulo", "B", True)
-            tableJoin.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("A", "Emp_Id"))
-            tableJoin.Where(New TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("A", "Articulo_Id"))
+            tableJoin = New TJoin(TTipoJoin.Left, "Articulo", "B", True)
+            tableJoin.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            tableJoin.Where(New TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Dim Update_Articulo As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
             Update_Articulo.Table = NombreTablaTemporal
             Update_Articulo.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" no existe."), " "), " "), " "), " "))
             Update_Articulo.From(New TFrom(NombreTablaTemporal, "A", True))
             Update_Articulo.From(tableJoin)
-            Update_Articulo.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Update_Articulo.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             ' With the left join, a null B.Emp_Id means no Articulo row matched the company
             ' and code.
-            Update_Articulo.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIn, New TValue("NULL"))
+            Update_Articulo.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New TValue("NULL"))
             If Not Update_Articulo.Execute() Then
                 Throw New Exception(Update_Articulo.MSG_Error)
             End If
@@ -186,20 +186,20 @@ Partial Public Class TDistribucion
             Update_Articulo = Nothing
 
             'Verifica que el articulo no sea suelto
-            tableIngredActivos = New TJoin(TTipoJoin.JoinLeft, "Articulo", "B", True)
-            tableIngredActivos.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("A", "Emp_Id"))
-            tableIngredActivos.Where(New TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("A", "Articulo_Id"))
+            tableIngredActivos = New TJoin(TTipoJoin.Left, "Articulo", "B", True)
+            tableIngredActivos.Where(New TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            tableIngredActivos.Where(New TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             Dim Update_ArticuloSuelto As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
             Update_ArticuloSuelto.Table = NombreTablaTemporal
             Update_ArticuloSuelto.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" no debe ser suelto."), " "), " "), " "), " "))
             Update_ArticuloSuelto.From(New TFrom(NombreTablaTemporal, "A", True))
             Update_ArticuloSuelto.From(tableIngredActivos)
-            Update_ArticuloSuelto.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Update_ArticuloSuelto.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             ' Only a non-empty Articulo_Codigo_Padre rejects the row. A NULL parent code fails
             ' the comparison and passes. Rows missing from Articulo were already flagged, so
             ' the left join finds a match for every row still checked here.
-            Update_ArticuloSuelto.Where(New TField("B", "Articulo_Codigo_Padre"), WELVAVEX.AccesoDatos.OperadoresFiltros.oDistinto, New TValue(""))
+            Update_ArticuloSuelto.Where(New TField("B", "Articulo_Codigo_Padre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New TValue(""))
 
             If Not Update_ArticuloSuelto.Execute() Then
                 Throw New Exception(Update_ArticuloSuelto.MSG_Error)
@@ -208,15 +208,15 @@ Partial Public Class TDistribucion
             Update_ArticuloSuelto = Nothing
 
             'Verifica Articulo-Bodega
-            tableArtxB = New TJoin(TTipoJoin.JoinLeft, "Articulo_x_Bodega", "AxB", True)
-            tableArtxB.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AxB", "Emp_Id"))
-            tableArtxB.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AxB", "Articulo_Id"))
+            tableArtxB = New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
+            tableArtxB.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
+            tableArtxB.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AxB", "Articulo_Id"))
             ' The company, branch and CEDI warehouse filters sit in the join condition, not in
             ' the WHERE. An item with no link to that warehouse still yields a row with null
             ' AxB columns, which the null test on AxB.Emp_Id catches.
-            tableArtxB.Where(New TField("AxB", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(pParam.Empresa))
-            tableArtxB.Where(New TField("AxB", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(pParam.Sucursal))
-            tableArtxB.Where(New TField("AxB", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(pParam.BodegaCEDI))
+            tableArtxB.Where(New TField("AxB", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            tableArtxB.Where(New TField("AxB", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
+            tableArtxB.Where(New TField("AxB", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pParam.BodegaCEDI))
 
             Dim Update_ArticulosxB As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
 
@@ -224,8 +224,8 @@ Partial Public Class TDistribucion
             Update_ArticulosxB.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" no esta ligado a la bodega del CEDI."), " "), " "), " "), " "))
             Update_ArticulosxB.From(New TFrom(NombreTablaTemporal, "A", True))
             Update_ArticulosxB.From(tableArtxB)
-            Update_ArticulosxB.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
-            Update_ArticulosxB.Where(New TField("AxB", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIn, New TValue("NULL"))
+            Update_ArticulosxB.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
+            Update_ArticulosxB.Where(New TField("AxB", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New TValue("NULL"))
 
             If Not Update_ArticulosxB.Execute() Then
                 Throw New Exception(Update_ArticulosxB.MSG_Error)
@@ -234,11 +234,11 @@ Partial Public Class TDistribucion
             Update_ArticulosxB = Nothing
 
             'Verifica Articulo-Sucursal
-            tableActivosVenta = New TJoin(TTipoJoin.JoinInner, "Articulo_x_Sucursal", "AxS", True)
-            tableActivosVenta.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AxS", "Emp_Id"))
-            tableActivosVenta.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TField("AxS", "Articulo_Id"))
-            tableActivosVenta.Where(New TField("AxS", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(pParam.Empresa))
-            tableActivosVenta.Where(New TField("AxS", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(pParam.Sucursal))
+            tableActivosVenta = New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AxS", True)
+            tableActivosVenta.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
+            tableActivosVenta.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
+            tableActivosVenta.Where(New TField("AxS", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            tableActivosVenta.Where(New TField("AxS", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 
             Dim Update_ArticulosxS As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
 
@@ -246,11 +246,11 @@ Partial Public Class TDistribucion
             Update_ArticulosxS.SetValue("MsgError", New TConcat(New TValue("En la fila "), New TConcat(New TConvertToString((New TField("Linea"))), New TConcat(New TValue(" el código del artículo "), New TConcat(New TField("A", "Articulo_Id"), New TValue(" no esta activo para la venta."), " "), " "), " "), " "))
             Update_ArticulosxS.From(New TFrom(NombreTablaTemporal, "A", True))
             Update_ArticulosxS.From(tableActivosVenta)
-            Update_ArticulosxS.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(""))
+            Update_ArticulosxS.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(""))
             ' Because the join is inner, only items with a branch record whose
             ' AxS_Activo_Venta is false are flagged. An item with no Articulo_x_Sucursal
             ' record for the branch passes this check.
-            Update_ArticulosxS.Where(New TField("AxS", "AxS_Activo_Venta"), WELVAVEX.AccesoDatos.OperadoresFiltros.oIgual, New TValue(False))
+            Update_ArticulosxS.Where(New TField("AxS", "AxS_Activo_Venta"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(False))
 
             If Not Update_ArticulosxS.Execute() Then
                 Throw New Exception(Update_ArticulosxS.MSG_Error)
@@ -262,7 +262,7 @@ Partial Public Class TDistribucion
             queryErrorData.Selected(New TField("A", "Articulo_Id", "Articulo"))
             queryErrorData.Selected(New TField("A", "MsgError", "Descripcion_Error"))
             queryErrorData.From(New TFrom(NombreTablaTemporal, "A", True))
-            queryErrorData.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.oDistinto, New TValue(""))
+            queryErrorData.Where(New TField("MsgError"), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New TValue(""))
 
             ' Any flagged row means only the error list is returned. The load tables are built
             ' only when no row has an error.

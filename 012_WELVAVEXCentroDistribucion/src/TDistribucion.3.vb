@@ -19,7 +19,7 @@ Partial Public Class TDistribucion
             If Not Modify() Then
                 Return False
             End If
-            Dim JoinBodega As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Articulo_x_Bodega", "B", True)
+            Dim JoinBodega As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Articulo_x_Bodega", "B", True)
             JoinBodega.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"))
             JoinBodega.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "Suc_Id"))
             JoinBodega.Where(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"))
@@ -40,7 +40,7 @@ Partial Public Class TDistribucion
             ' Keeps only articles whose free stock (existence minus committed) is below the
             ' quantity to distribute. For example, 10 in stock with 4 committed leaves 6, so a
             ' line distributing 8 is listed.
-            Query.Where(New TField("", "AxB_Existencia - AxB_Comprometido"), OperadoresFiltros.MenorQue, New TField("A", "Detalle_Cantidad_Dist"))
+            Query.Where(New TField("", "AxB_Existencia - AxB_Comprometido"), OperadoresFiltros.Menor, New TField("A", "Detalle_Cantidad_Dist"))
             ' A True result does not mean stock is sufficient. The caller must check whether the
             ' "Encabezado" table has rows; each row is an article that exceeds stock.
             If Query.Open Then
@@ -179,30 +179,30 @@ Partial Public Class TDistribucion
     ''' </summary>
     Private Function Cargar_Articulos_Distribucion(pParam As ParamFilter) As DataTable
         Try
-            Dim InnerArticulo As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Articulo", "B", True)
+            Dim InnerArticulo As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Articulo", "B", True)
             InnerArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             InnerArticulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             ' Articles with no stock row in the given warehouse, or with no branch price row, are
             ' excluded by these inner joins.
-            Dim InnerArticulo_x_Bodega As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Articulo_x_Bodega", "C", True)
+            Dim InnerArticulo_x_Bodega As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Articulo_x_Bodega", "C", True)
             InnerArticulo_x_Bodega.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             InnerArticulo_x_Bodega.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             InnerArticulo_x_Bodega.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pParam.Bodega))
             InnerArticulo_x_Bodega.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            Dim InnerArticulo_x_Sucursal As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Articulo_x_Sucursal", "D", True)
+            Dim InnerArticulo_x_Sucursal As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Articulo_x_Sucursal", "D", True)
             InnerArticulo_x_Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             InnerArticulo_x_Sucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
             InnerArticulo_x_Sucursal.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
             ' These are left joins so that articles without a sales tax are still listed, with a
             ' tax of 0.
-            Dim InnerImpuesto_Articulo As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Impuesto_Articulo", "E", True)
+            Dim InnerImpuesto_Articulo As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Impuesto_Articulo", "E", True)
             InnerImpuesto_Articulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             InnerImpuesto_Articulo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
-            Dim InnerImpuesto_Sucursal As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Impuesto_Sucursal", "F", True)
+            Dim InnerImpuesto_Sucursal As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Impuesto_Sucursal", "F", True)
             InnerImpuesto_Sucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             InnerImpuesto_Sucursal.Where(New TField("E", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("F", "Impuesto_Id"))
             InnerImpuesto_Sucursal.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))

@@ -69,15 +69,15 @@ Partial Public Class TDistribucion
 
             ' B is joined on Emp_Id alone, because its Suc_Id is NULL and it carries no document
             ' key.
-            Dim vTmp As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, vTmpSum, "B", True)
+            Dim vTmp As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, vTmpSum, "B", True)
             vTmp.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Emp_Id"))
 
 
-            Dim vArt As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, "Articulo_Info", "C", True)
+            Dim vArt As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo_Info", "C", True)
             vArt.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
             vArt.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Articulo_Id"))
 
-            Dim vAxB As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, "Articulo_x_Bodega", "D", True)
+            Dim vAxB As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo_x_Bodega", "D", True)
             vAxB.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "Emp_Id"))
             ' Stock comes from the warehouse of the document header. Articles with no
             ' Articulo_x_Bodega or Articulo_x_Sucursal row for it are dropped by the inner joins.
@@ -85,17 +85,17 @@ Partial Public Class TDistribucion
             vAxB.Where(New AccesoDatos.TField("A", "Bodega_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "Bodega_Id"))
             vAxB.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "Articulo_Id"))
 
-            Dim vAxS As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner_Join, "Articulo_x_Sucursal", "E", True)
+            Dim vAxS As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo_x_Sucursal", "E", True)
             vAxS.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
             vAxS.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Suc_Id"))
             vAxS.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Articulo_Id"))
 
             ' Left joins keep articles with no tax row.
-            Dim vIArt As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Impuesto_Articulo", "F", True)
+            Dim vIArt As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Impuesto_Articulo", "F", True)
             vIArt.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Emp_Id"))
             vIArt.Where(New AccesoDatos.TField("B", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Articulo_Id"))
 
-            Dim vISuc As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left_Join, "Impuesto_Sucursal", "G", True)
+            Dim vISuc As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Impuesto_Sucursal", "G", True)
             vISuc.Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("G", "Emp_Id"))
             vISuc.Where(New AccesoDatos.TField("F", "Impuesto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("G", "Impuesto_Id"))
             vISuc.Where(New AccesoDatos.TField("E", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("G", "Suc_Id"))
@@ -108,12 +108,12 @@ Partial Public Class TDistribucion
                 .Selected(New AccesoDatos.TField("B", "Articulo_Id"))
                 .Selected(New AccesoDatos.TField("C", "Articulo_Nombre", "Articulo_Nombre"))
                 ' Detalle_Bonificacion is always inserted as 0, so this equals Detalle_Cantidad.
-                .Selected(New AccesoDatos.TExpOperation(New AccesoDatos.TField("B", "Detalle_Cantidad"), AccesoDatos.OperacionExp.Mas, New AccesoDatos.TField("B", "Detalle_Bonificacion"), "Cantidad_Scaneo"))
+                .Selected(New AccesoDatos.TExpOperation(New AccesoDatos.TField("B", "Detalle_Cantidad"), AccesoDatos.OperacionExp.Suma, New AccesoDatos.TField("B", "Detalle_Bonificacion"), "Cantidad_Scaneo"))
                 .Selected(New AccesoDatos.TValue(0, "Cantidad_Distribuir"))
                 .Selected(New AccesoDatos.TField("C", "Articulo_Decimales", "Articulo_Decimales"))
                 ' Available stock is existence minus committed, for example 50 - 12 = 38. It goes
                 ' negative when more is committed than exists.
-                .Selected(New AccesoDatos.TExpOperation(New AccesoDatos.TField("D", "AxB_Existencia"), AccesoDatos.OperacionExp.Menos, New AccesoDatos.TField("D", "AxB_Comprometido"), "Cantidad_Disponible"))
+                .Selected(New AccesoDatos.TExpOperation(New AccesoDatos.TField("D", "AxB_Existencia"), AccesoDatos.OperacionExp.Resta, New AccesoDatos.TField("D", "AxB_Comprometido"), "Cantidad_Disponible"))
                 .Selected(New AccesoDatos.TField("E", "AxS_Precio1", "Precio"))
                 ' Sales tax percentages of the article in that branch are added, for example 13
                 ' and 2 give 15. NULL becomes 0 when the article has no such tax.

@@ -36,34 +36,34 @@ Partial Public Class TDistribucion
                 lTablaDeta = "Boleta_Local_Detalle_Hist"
             End If
 
-            Dim JGenerico As New TJoin(TTipoJoin.JOIN, lTablaDeta, "B", True)
+            Dim JGenerico As New TJoin(TTipoJoin.Inner, lTablaDeta, "B", True)
             JGenerico.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             JGenerico.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             JGenerico.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
             JGenerico.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TField("B", "Boleta_Id"))
 
-            Dim JArticulo = New TJoin(TTipoJoin.JOIN, "Articulo_Info", "C", True)
+            Dim JArticulo = New TJoin(TTipoJoin.Inner, "Articulo_Info", "C", True)
             JArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JArticulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            Dim JAxB = New TJoin(TTipoJoin.JOIN, "Articulo_x_Bodega", "D", True)
+            Dim JAxB = New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "D", True)
             JAxB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             JAxB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
             JAxB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("D", "Bodega_Id"))
             JAxB.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
-            Dim JAxS = New TJoin(TTipoJoin.JOIN, "Articulo_x_Sucursal", "E", True)
+            Dim JAxS = New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "E", True)
             JAxS.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             JAxS.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
             JAxS.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
             ' LEFT JOIN so an article with no tax rows still appears; its Impuesto then falls back
             ' to 0.
-            Dim JImpuestoArticulo = New TJoin(TTipoJoin.LEFTJOIN, "Impuesto_Articulo", "F", True)
+            Dim JImpuestoArticulo = New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "F", True)
             JImpuestoArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             JImpuestoArticulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("F", "Articulo_Id"))
 
-            Dim JImpuestoSucursal = New TJoin(TTipoJoin.LEFTJOIN, "Impuesto_Sucursal", "G", True)
+            Dim JImpuestoSucursal = New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "G", True)
             JImpuestoSucursal.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             JImpuestoSucursal.Where(New TField("F", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("G", "Impuesto_Id"))
             ' The branch tax is matched on the article's own branch (E.Suc_Id), and only taxes
@@ -88,7 +88,7 @@ Partial Public Class TDistribucion
             SQL.Selected(New TField("B", "Articulo_Id"))
             SQL.Selected(New TField("B", "Detalle_Art_Nombre", "Articulo_Nombre"))
             ' Received quantity plus bonus, e.g. 10 entered + 2 bonus = 12.
-            SQL.Selected(New TExpOperation(New TField("B", "Detalle_Cantidad_Entrada"), OperacionExp.MAS, New TField("B", "Detalle_Bonificacion"), "Cantidad_Scaneo"))
+            SQL.Selected(New TExpOperation(New TField("B", "Detalle_Cantidad_Entrada"), OperacionExp.Suma, New TField("B", "Detalle_Bonificacion"), "Cantidad_Scaneo"))
             ' Zero columns keep the same column set as Cargar_Distribucion_Articulos so callers
             ' can fill either table the same way.
             SQL.Selected(New TValue(0, "Cantidad_Distribuir"))
@@ -165,7 +165,7 @@ Partial Public Class TDistribucion
         Try
             ' Articulos que estan en la bodega de distribucion
 
-            Dim JAxB = New TJoin(TTipoJoin.JOIN, "Articulo_x_Bodega", "AxB", True)
+            Dim JAxB = New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "AxB", True)
             JAxB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
             ' Stock is read only for the given branch and its BodegaCEDI warehouse. Without a
             ' stock row or a branch row the article is left out, giving an empty table rather than
@@ -174,12 +174,12 @@ Partial Public Class TDistribucion
             JAxB.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pParam.BodegaCEDI))
             JAxB.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_Id"))
 
-            Dim JAxS = New TJoin(TTipoJoin.JOIN, "Articulo_x_Sucursal", "AxS", True)
+            Dim JAxS = New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AxS", True)
             JAxS.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             JAxS.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxS", "Suc_Id"))
             JAxS.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
 
-            Dim JISucu = New TJoin(TTipoJoin.LEFTJOIN, "Impuesto_Sucursal", "ISU", True)
+            Dim JISucu = New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "ISU", True)
             JISucu.Where(New TField("IA", "Emp_Id"), OperadoresFiltros.Igual, New TField("ISU", "Emp_Id"))
             JISucu.Where(New TField("IA", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("ISU", "Impuesto_Id"))
             JISucu.Where(New TField("ISU", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
@@ -196,7 +196,7 @@ Partial Public Class TDistribucion
             ImpuSQL.Where(New TField("IA", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pParam.Articulo))
 
             ' LEFT JOIN so an article without tax still appears, with Impuesto 0.
-            Dim JImpu = New TJoin(TTipoJoin.LEFTJOIN, ImpuSQL, "IA")
+            Dim JImpu = New TJoin(TTipoJoin.Left, ImpuSQL, "IA")
             JImpu.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros.Igual, New TField("IA", "Emp_Id"))
             JImpu.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("IA", "Articulo_Id"))
 

@@ -30,10 +30,10 @@ Partial Public Class TDistribucion
                 SQuery_Detalle.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
                 SQuery_Detalle.Where(New TField("Dist_Id"), OperadoresFiltros.Igual, New TValue(pParam.DistribucionID))
 
-                Dim TJoin_Sucursal As New TJoin(TTipoJoin.Interno, "Sucursal", "S", True)
+                Dim TJoin_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
                 TJoin_Sucursal.Where(New TField("SC", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 TJoin_Sucursal.Where(New TField("SC", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
-                Dim TJoin_Parametro_Sucursal As New TJoin(TTipoJoin.Interno, "Parametro_Sucursal", "PS", True)
+                Dim TJoin_Parametro_Sucursal As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "PS", True)
                 TJoin_Parametro_Sucursal.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("PS", "Emp_Id"))
                 TJoin_Parametro_Sucursal.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TField("PS", "Suc_Id"))
                 ' Stock is read from each branch's billing warehouse, since this parameter's value
@@ -41,21 +41,21 @@ Partial Public Class TDistribucion
                 ' Bodega_Facturacion parameter, or without the item in that warehouse, is left
                 ' out.
                 TJoin_Parametro_Sucursal.Where(New TField("PS", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
-                Dim TJoin_Articulo_x_Compra As New TJoin(TTipoJoin.Interno, "Articulo_x_Compra", "AxC", True)
+                Dim TJoin_Articulo_x_Compra As New TJoin(TTipoJoin.Inner, "Articulo_x_Compra", "AxC", True)
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxC", "Suc_Id"))
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Parametro_Valor"), OperadoresFiltros.Igual, New TField("AxC", "Bodega_Id"))
                 ' Left join so branches with nothing assigned on this distribution still appear.
                 ' Dist_ID sits in the join condition rather than in WHERE, which keeps those
                 ' branches instead of dropping them.
-                Dim TJoin_Detalle As New TJoin(TTipoJoin.Izquierdo, "Inv_Dist_Detalle_Ped", "D", True)
+                Dim TJoin_Detalle As New TJoin(TTipoJoin.Left, "Inv_Dist_Detalle_Ped", "D", True)
                 TJoin_Detalle.Where(New TField("AxC", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 TJoin_Detalle.Where(New TField("AxC", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Destino"))
                 TJoin_Detalle.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
                 TJoin_Detalle.Where(New TField("D", "Dist_ID"), OperadoresFiltros.Igual, New TValue(pParam.DistribucionID))
 
                 Dim SQuery_Resultado As New TQuery(_Transaccion.Conexion)
-                SQuery_Resultado.Selected(New TCast(New TField("S", "Suc_Id"), TypeField.Entero, "ID"))
+                SQuery_Resultado.Selected(New TCast(New TField("S", "Suc_Id"), TypeField.Int, "ID"))
                 SQuery_Resultado.Selected(New TField("S", "Suc_Nombre", "Nombre"))
                 SQuery_Resultado.Selected(New TField("AxC", "Articulo_Id", "Articulo"))
                 ' Branches with no detail row show Cantidad 0 instead of null.
@@ -74,7 +74,7 @@ Partial Public Class TDistribucion
                 ' The center's own branch ID is matched as Cedi_Id, so the SC rows are the
                 ' branches it serves.
                 SQuery_Resultado.Where(New TField("SC", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
-                SQuery_Resultado.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Contenido, Nothing, SQuery_Detalle)
+                SQuery_Resultado.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.En, Nothing, SQuery_Detalle)
                 SQuery_Resultado.Where(New TField("AxC", "AxC_Activo"), OperadoresFiltros.Igual, New TValue(True))
                 SQuery_Resultado.OrdenBy(New TField("AxC", "Articulo_Id"), TipoOrden.Ascendente)
                 SQuery_Resultado.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
@@ -86,21 +86,21 @@ Partial Public Class TDistribucion
                     Throw New Exception("Cargar_Sucursales_Articulos: " & SQuery_Resultado.MSG_Error)
                 End If
             Else
-                Dim TJoin_Sucursal As New TJoin(TTipoJoin.Interno, "Sucursal", "S", True)
+                Dim TJoin_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
                 TJoin_Sucursal.Where(New TField("SC", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 TJoin_Sucursal.Where(New TField("SC", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
-                Dim TJoin_Parametro_Sucursal As New TJoin(TTipoJoin.Interno, "Parametro_Sucursal", "PS", True)
+                Dim TJoin_Parametro_Sucursal As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "PS", True)
                 TJoin_Parametro_Sucursal.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("PS", "Emp_Id"))
                 TJoin_Parametro_Sucursal.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TField("PS", "Suc_Id"))
                 TJoin_Parametro_Sucursal.Where(New TField("PS", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
-                Dim TJoin_Articulo_x_Compra As New TJoin(TTipoJoin.Interno, "Articulo_x_Compra", "AxC", True)
+                Dim TJoin_Articulo_x_Compra As New TJoin(TTipoJoin.Inner, "Articulo_x_Compra", "AxC", True)
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxC", "Suc_Id"))
                 TJoin_Articulo_x_Compra.Where(New TField("PS", "Parametro_Valor"), OperadoresFiltros.Igual, New TField("AxC", "Bodega_Id"))
                 TJoin_Articulo_x_Compra.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pParam.Articulo))
 
                 Dim SQuery_Resultado As New TQuery(_Transaccion.Conexion)
-                SQuery_Resultado.Selected(New TCast(New TField("S", "Suc_Id"), TypeField.Entero, "ID"))
+                SQuery_Resultado.Selected(New TCast(New TField("S", "Suc_Id"), TypeField.Int, "ID"))
                 SQuery_Resultado.Selected(New TField("S", "Suc_Nombre", "Nombre"))
                 SQuery_Resultado.Selected(New TField("AxC", "Articulo_Id", "Articulo"))
                 ' A new distribution has nothing assigned yet, so every quantity starts at 0.

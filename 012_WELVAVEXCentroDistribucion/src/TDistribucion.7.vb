@@ -143,7 +143,7 @@ Partial Public Class TDistribucion
                 nTABLE = "Boleta_Exterior_Detalle_Hist"
             End If
 
-            Dim nJoin4 As New TJoin(TTipoJoin.Izquierda, "Sucursal_x_Cedi", "D", True)
+            Dim nJoin4 As New TJoin(TTipoJoin.Left, "Sucursal_x_Cedi", "D", True)
             nJoin4.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             nJoin4.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Cedi_Id"))
             ' Drops, for each item, the branch stored as Destino in this distribution's saved
@@ -151,11 +151,11 @@ Partial Public Class TDistribucion
             ' supply.
             nJoin4.Where(New TField("", "(Select Count(*) From dbo.Inv_Dist_Detalle_Ped Where Emp_Id = A.Emp_Id And Suc_Id = A.Suc_Id And Dist_ID = " & pParam.DistribucionID & " And Articulo_Id = A.Articulo_Id And Destino = D.Suc_Id)"), OperadoresFiltros.Igual, 0)
 
-            Dim nJoin1 As New TJoin(TTipoJoin.Izquierda, "Sucursal", "B", True)
+            Dim nJoin1 As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
             nJoin1.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             nJoin1.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Dim nJoin2 As New TJoin(TTipoJoin.Izquierda, "Articulo_x_Compra", "C", True)
+            Dim nJoin2 As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "C", True)
             nJoin2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             nJoin2.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             ' Only purchase rows with a warehouse above 0 count toward stock and in-transit
@@ -164,7 +164,7 @@ Partial Public Class TDistribucion
             nJoin2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             Dim TSql As New TQuery(_Transaccion.Conexion)
-            TSql.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.Null, "ID"))
+            TSql.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.Int, "ID"))
             TSql.Selected(New TField("B", "Suc_Nombre", "Nombre"))
             TSql.Selected(New TField("A", "Articulo_id", "Articulo"))
             TSql.Selected(New TValue(0, "Cantidad"))
@@ -184,16 +184,16 @@ Partial Public Class TDistribucion
             TSql.GroupBy("B", "Suc_Nombre")
             TSql.GroupBy("A", "Articulo_Id")
 
-            Dim nJoin44 As New TJoin(TTipoJoin.Izquierda, "Sucursal_x_Cedi", "D", True)
+            Dim nJoin44 As New TJoin(TTipoJoin.Left, "Sucursal_x_Cedi", "D", True)
             nJoin44.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             nJoin44.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Cedi_Id"))
             nJoin44.Where(New TField("A", "Destino"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
-            Dim nJoin11 As New TJoin(TTipoJoin.Izquierda, "Sucursal", "B", True)
+            Dim nJoin11 As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
             nJoin11.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             nJoin11.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Dim nJoin22 As New TJoin(TTipoJoin.Izquierda, "Articulo_x_Compra", "C", True)
+            Dim nJoin22 As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "C", True)
             nJoin22.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             nJoin22.Where(New TField("A", "Destino"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             nJoin22.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Mayor, 0)

@@ -87,25 +87,25 @@ Partial Public Class TDistribucion
                 xTabla = "Boleta_Exterior_Detalle_Hist"
             End If
 
-            Dim xJoinExistXBodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "B")
+            Dim xJoinExistXBodega As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B")
             xJoinExistXBodega.Where(New TField("B", "Emp_Id"), Valor2:=New TField("A", "Emp_Id"))
             xJoinExistXBodega.Where(New TField("B", "Suc_Id"), Valor2:=New TField("A", "Suc_Id"))
             ' Blank article ids are excluded from the per-warehouse rows.
             xJoinExistXBodega.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Diferente, Valor2:=New TValue(""))
 
-            Dim xJoinArticuloXCompra As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "C")
+            Dim xJoinArticuloXCompra As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "C")
             xJoinArticuloXCompra.Where(New TField("C", "Emp_Id"), Valor2:=New TField("A", "Emp_Id"))
             xJoinArticuloXCompra.Where(New TField("C", "Suc_Id"), Valor2:=New TField("A", "Suc_Id"))
             xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), Valor2:=New TField("B", "Articulo_Id"))
             xJoinArticuloXCompra.Where(New TField("C", "Bodega_Id"), Valor2:=New TField("B", "Bodega_Id"))
             xJoinArticuloXCompra.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Diferente, Valor2:=New TValue(""))
 
-            Dim xJoinDetalleBoleta As New TJoin(TTipoJoin.LeftJoin, xTabla, "D")
+            Dim xJoinDetalleBoleta As New TJoin(TTipoJoin.Left, xTabla, "D")
             xJoinDetalleBoleta.Where(New TField("D", "Emp_Id"), Valor2:=New TField("B", "Emp_Id"))
             xJoinDetalleBoleta.Where(New TField("D", "Articulo_Id"), Valor2:=New TField("B", "Articulo_Id"))
 
             'Este join permite saber cual es la bodega temporal
-            Dim xJoinParametros As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P")
+            Dim xJoinParametros As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "P")
             ' The inner join keeps only branches that have a Bodega_RecepcionMercaderia parameter.
             ' Its value is cast to an integer so it can be compared with B.Bodega_Id.
             xJoinParametros.Where(New TField("S", "Emp_Id"), Valor2:=New TField("P", "Emp_Id"))
@@ -115,17 +115,17 @@ Partial Public Class TDistribucion
             Dim xConsultaJoinSucursalParametro As New TQuery(_Transaccion.Conexion)
             xConsultaJoinSucursalParametro.Selected(New TField("S", "Emp_Id", "Emp_Id"))
             xConsultaJoinSucursalParametro.Selected(New TField("S", "Suc_Id", "Suc_Id"))
-            xConsultaJoinSucursalParametro.Selected(New TCast(New TField("P", "Parametro_Valor"), TypeField.EntInt, "Bodega_Id"))
+            xConsultaJoinSucursalParametro.Selected(New TCast(New TField("P", "Parametro_Valor"), TypeField.Int, "Bodega_Id"))
             xConsultaJoinSucursalParametro.From(New TFrom("Sucursal", "S"))
             xConsultaJoinSucursalParametro.From(xJoinParametros)
 
-            Dim xJoinBodegaTemporal As New TJoin(TTipoJoin.LeftJoin, xConsultaJoinSucursalParametro, "JSP")
+            Dim xJoinBodegaTemporal As New TJoin(TTipoJoin.Left, xConsultaJoinSucursalParametro, "JSP")
             xJoinBodegaTemporal.Where(New TField("B", "Emp_Id"), Valor2:=New TField("JSP", "Emp_Id"))
             xJoinBodegaTemporal.Where(New TField("B", "Suc_Id"), Valor2:=New TField("JSP", "Suc_Id"))
             xJoinBodegaTemporal.Where(New TField("B", "Bodega_Id"), Valor2:=New TField("JSP", "Bodega_Id"))
 
 
-            xConsulta.Selected(New TCast(New TField("A", "Suc_Id"), TypeField.EntBig, "ID"))
+            xConsulta.Selected(New TCast(New TField("A", "Suc_Id"), TypeField.Int, "ID"))
             xConsulta.Selected(New TField("A", "Suc_Nombre", "Nombre"))
             xConsulta.Selected(New TField("B", "Articulo_id", "Articulo"))
             xConsulta.Selected(New TValue(0, "Cantidad"))
@@ -191,17 +191,17 @@ Partial Public Class TDistribucion
             End If
 
             'Join para tener la sucursal
-            Dim xJoinSucursales As New TJoin(TTipoJoin.LeftJoin, "Sucursal_x_Cedi", "D")
+            Dim xJoinSucursales As New TJoin(TTipoJoin.Left, "Sucursal_x_Cedi", "D")
             xJoinSucursales.Where(New TField("A", "Emp_Id"), Valor2:=New TField("D", "Emp_Id"))
             ' Only branches registered under this centre (Cedi_Id equal to the current branch) are
             ' joined.
             xJoinSucursales.Where(New TField("D", "Cedi_Id"), Valor2:=New TValue(pParam.Sucursal))
 
-            Dim xJoinSucursales1 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B")
+            Dim xJoinSucursales1 As New TJoin(TTipoJoin.Left, "Sucursal", "B")
             xJoinSucursales1.Where(New TField("D", "Emp_Id"), Valor2:=New TField("B", "Emp_Id"))
             xJoinSucursales1.Where(New TField("D", "Suc_Id"), Valor2:=New TField("B", "Suc_Id"))
 
-            Dim xJoinExistXBodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "C")
+            Dim xJoinExistXBodega As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "C")
             xJoinExistXBodega.Where(New TField("B", "Emp_Id"), Valor2:=New TField("C", "Emp_Id"))
             xJoinExistXBodega.Where(New TField("B", "Suc_Id"), Valor2:=New TField("C", "Suc_Id"))
             ' Warehouse 0 is left out of the stock and transit figures.
@@ -209,7 +209,7 @@ Partial Public Class TDistribucion
             xJoinExistXBodega.Where(New TField("A", "Articulo_Id"), Valor2:=New TField("C", "Articulo_Id"))
 
             Dim xConsulta As New TQuery(_Transaccion.Conexion)
-            xConsulta.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.EntBig, "ID"))
+            xConsulta.Selected(New TCast(New TField("B", "Suc_Id"), TypeField.Int, "ID"))
             xConsulta.Selected(New TField("B", "Suc_Nombre", "Nombre"))
             xConsulta.Selected(New TField("C", "Articulo_id", "Articulo"))
             ' Cantidad and Sugerido start at 0 so the list has the columns the allocation fills in

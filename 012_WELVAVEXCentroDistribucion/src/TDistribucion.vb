@@ -243,12 +243,12 @@ Partial Public Class TDistribucion
             ' Applied distributions are filtered on their apply date, all others on their creation
             ' date. The range excludes FechaDesde and includes FechaHasta.
             If Param.Estado = "AP" Then
-                _Tabla.Where(New TField("A", "Dist_Fecha_Aplica"), OperadoresFiltros.Mayor_Que, New TValue(Param.FechaDesde))
-                _Tabla.Where(New TField("A", "Dist_Fecha_Aplica"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.FechaHasta))
+                _Tabla.Where(New TField("A", "Dist_Fecha_Aplica"), OperadoresFiltros.Mayor, New TValue(Param.FechaDesde))
+                _Tabla.Where(New TField("A", "Dist_Fecha_Aplica"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             Else
-                _Tabla.Where(New TField("A", "Dist_Fecha_Crea"), OperadoresFiltros.Mayor_Que, New TValue(Param.FechaDesde))
-                _Tabla.Where(New TField("A", "Dist_Fecha_Crea"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.FechaHasta))
+                _Tabla.Where(New TField("A", "Dist_Fecha_Crea"), OperadoresFiltros.Mayor, New TValue(Param.FechaDesde))
+                _Tabla.Where(New TField("A", "Dist_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             End If
 

@@ -196,8 +196,8 @@ Public Class TGuia
             Dim SP As New TStoreProcedure(_Transaccion.Conexion)
             SP.ResultData = True
             SP.SpName = "INV_Guia_Trans_IMP"
-            SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.In)
-            SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.In)
+            SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.Input)
             If Not SP.Execute() Then
                 Save_Msg(Me, SP.MSG_Error, "Imprimir")
                 _MsgError = SP.MSG_Error
@@ -224,14 +224,14 @@ Public Class TGuia
             Estado.AddWhen(New TValue("LI"), New TValue("LIQUIDADO"))
             Dim Query As New TQuery(_Transaccion.Conexion)
             Query.Selected(New TField("A", "Guia_Id", "Guia"))
-            Query.Selected(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.Dia, "Fecha"))
+            Query.Selected(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.ddMMYYYY, "Fecha"))
             Query.Selected(Estado)
             Query.From(New TFrom("Inv_Guia_Encabezado", "A", True))
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             ' Both bounds are inclusive. If creation dates include a time of day, a final date at
             ' midnight leaves out guides created later that day.
-            Query.Where(New TField("A", "Guia_Fec_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-            Query.Where(New TField("A", "Guia_Fec_Crea"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+            Query.Where(New TField("A", "Guia_Fec_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            Query.Where(New TField("A", "Guia_Fec_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 
             If Query.Open Then
                 Clear()
@@ -333,9 +333,9 @@ Public Class TGuia
     Private Function Aplicar_Guia() As Boolean
         Dim SP As New TStoreProcedure(_Transaccion.Conexion)
         SP.SpName = "INV_Guia_Trans_Aplicar"
-        SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.In)
-        SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.In)
-        SP.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.In)
+        SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+        SP.Param(New TValue(_Cols.Guia_id), TTipoParamSP.Input)
+        SP.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
         If Not SP.Execute() Then
             _MsgError = SP.MSG_Error
             Return False
@@ -914,11 +914,11 @@ Public Class TGuia
         Dim sp As New TStoreProcedure(_Transaccion.Conexion)
         sp.Clear()
         sp.SpName = "Inv_Guia_Trans_Liquidar"
-        sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.In)
-        sp.Param(New TValue(pCaja), TTipoParamSP.In)
-        sp.Param(New TValue(pUsuario), TTipoParamSP.In)
-        sp.Param(New TValue(_Cols.Guia_id), TTipoParamSP.In)
-        sp.Param(New TValue(pBodega), TTipoParamSP.In)
+        sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+        sp.Param(New TValue(pCaja), TTipoParamSP.Input)
+        sp.Param(New TValue(pUsuario), TTipoParamSP.Input)
+        sp.Param(New TValue(_Cols.Guia_id), TTipoParamSP.Input)
+        sp.Param(New TValue(pBodega), TTipoParamSP.Input)
         If Not sp.Execute Then
             _MsgError = sp.MSG_Error
             Return False

@@ -355,9 +355,9 @@ Partial Public Class TPrefacProforma
                 ' Quotes have no such columns. Constants (0, "GU", 0 cast to currency) keep the
                 ' result set the same shape as for a pre-invoice.
                 command.Selected(New AccesoDatos.TValue(0, "Proforma_Id"))
-                command.Selected(New AccesoDatos.TCast(New AccesoDatos.TValue(0), AccesoDatos.TypeField.CurrencyField, "PrefacProf_Porc_Descuento"))
+                command.Selected(New AccesoDatos.TCast(New AccesoDatos.TValue(0), AccesoDatos.TypeField.Money, "PrefacProf_Porc_Descuento"))
                 command.Selected(New AccesoDatos.TValue("GU", "PrefacProf_Estado"))
-                command.Selected(New AccesoDatos.TCast(New AccesoDatos.TValue(0), AccesoDatos.TypeField.CurrencyField, "PrefacProf_Servicios"))
+                command.Selected(New AccesoDatos.TCast(New AccesoDatos.TValue(0), AccesoDatos.TypeField.Money, "PrefacProf_Servicios"))
                 ' The client name column keeps its own name here (Proforma_Cliente, not
                 ' Prefactura_Cliente), so readers must check the type.
                 command.Selected(New AccesoDatos.TField("A", "Proforma_Cliente"))

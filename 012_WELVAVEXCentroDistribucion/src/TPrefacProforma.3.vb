@@ -32,8 +32,8 @@ Partial Public Class TPrefacProforma
                 vEstado.AddWhen(New TValue("GU"), New TValue("GUARDADO"))
                 Filter.Selected(vEstado)
             End If
-            Filter.Selected(New TDateTOString(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), FormatoFechas.ANSI, "Fecha"))
-            Filter.Selected(New TDateTOString(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha_Vencimiento")), FormatoFechas.ANSI, "Vence"))
+            Filter.Selected(New TDateTOString(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), FormatoFechas.YYYYMMdd, "Fecha"))
+            Filter.Selected(New TDateTOString(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha_Vencimiento")), FormatoFechas.YYYYMMdd, "Vence"))
 
             Filter.From(New TFrom(String.Concat("PV_", _Cols.Tipo.ToString, "_Encabezado"), "A", True))
             Filter.From(New TFrom("Cliente", "B", True))
@@ -43,8 +43,8 @@ Partial Public Class TPrefacProforma
             ' "TO" means all states, so no state filter is added.
             If Param.Estado <> "TO" Then Filter.Where(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Estado")), OperadoresFiltros.Igual, New TValue(Param.Estado))
             ' Both date bounds are inclusive.
-            Filter.Where(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), OperadoresFiltros.Mayor_Igual_Que, New TValue(Param.FechaDesde))
-            Filter.Where(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), OperadoresFiltros.Menor_Igual_Que, New TValue(Param.FechaHasta))
+            Filter.Where(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Filter.Where(New TField("A", String.Concat(_Cols.Tipo.ToString, "_Fecha")), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
             Filter.OrdenBy("A", String.Concat(_Cols.Tipo.ToString, "_Fecha"), TipoOrden.Descendente)
             If Param.TipoFiltro = TParam.Cliente Then
                 Filter.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
@@ -175,10 +175,10 @@ Partial Public Class TPrefacProforma
             ' Needed so the procedure's result rows come back in Data.
             PV_Inv_Vendedor.ResultData = True
             PV_Inv_Vendedor.SpName = "INV_Prefactura_Verificar_Disp"
-            PV_Inv_Vendedor.Param(New TValue(pParam.Empresa), TTipoParamSP.Entrada)
-            PV_Inv_Vendedor.Param(New TValue(pParam.Sucursal), TTipoParamSP.Entrada)
-            PV_Inv_Vendedor.Param(New TValue(pParam.Bodega), TTipoParamSP.Entrada)
-            PV_Inv_Vendedor.Param(New TValue(pParam.Id), TTipoParamSP.Entrada)
+            PV_Inv_Vendedor.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+            PV_Inv_Vendedor.Param(New TValue(pParam.Sucursal), TTipoParamSP.Input)
+            PV_Inv_Vendedor.Param(New TValue(pParam.Bodega), TTipoParamSP.Input)
+            PV_Inv_Vendedor.Param(New TValue(pParam.Id), TTipoParamSP.Input)
             If Not PV_Inv_Vendedor.Execute Then
                 Save_Msg(Me, PV_Inv_Vendedor.MSG_Error, NameOf(VerificarDisponible))
                 _MsgError = PV_Inv_Vendedor.MSG_Error
@@ -242,12 +242,12 @@ Partial Public Class TPrefacProforma
                 PV_Facturar.SpName = "Inv_Prefactura_Aplicar"
                 ' Positional parameters: company, branch, warehouse, pre-invoice, user, then the
                 ' amount from _Moneda_Tipo_Cambio.
-                PV_Facturar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(pBodega_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Prefactura_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Moneda_Tipo_Cambio.Col.Monto), TTipoParamSP.Entrada)
+                PV_Facturar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(pBodega_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Prefactura_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Moneda_Tipo_Cambio.Col.Monto), TTipoParamSP.Input)
                 If Not PV_Facturar.Execute Then Throw New Exception(PV_Facturar.MSG_Error)
 
             Else
@@ -290,12 +290,12 @@ Partial Public Class TPrefacProforma
 
                 PV_Facturar.SpName = "Inv_Prefactura_Facturar"
                 ' Parameters are positional and must keep the order the stored procedure declares.
-                PV_Facturar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(pBodega_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Prefactura_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Entrada)
-                PV_Facturar.Param(New TValue(_Moneda_Tipo_Cambio.Col.Monto), TTipoParamSP.Entrada)
+                PV_Facturar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(pBodega_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Prefactura_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Input)
+                PV_Facturar.Param(New TValue(_Moneda_Tipo_Cambio.Col.Monto), TTipoParamSP.Input)
                 If Not PV_Facturar.Execute Then Throw New Exception(PV_Facturar.MSG_Error)
 
             Else

@@ -52,9 +52,9 @@ Partial Public Class TPrefacProforma
             ' Direct-billed orders are priced on the quantity ordered, while all others use
             ' the audited quantity.
             If Pedido_Factura_Directo = True Then
-                cmd.Selected(New TSum(New TExpOperation(New TField("P", "Detalle_Total"), OperacionExp.Multiplicacion, New TField("D", "Detalle_Cantidad_Pedida")), "Monto"))
+                cmd.Selected(New TSum(New TExpOperation(New TField("P", "Detalle_Total"), OperacionExp.Mult, New TField("D", "Detalle_Cantidad_Pedida")), "Monto"))
             Else
-                cmd.Selected(New TSum(New TExpOperation(New TField("P", "Detalle_Total"), OperacionExp.Multiplicacion, New TField("D", "Detalle_Cantidad_Auditada")), "Monto"))
+                cmd.Selected(New TSum(New TExpOperation(New TField("P", "Detalle_Total"), OperacionExp.Mult, New TField("D", "Detalle_Cantidad_Auditada")), "Monto"))
             End If
             cmd.From(New TFrom("PV_Prefactura_Detalle", "P", True))
             cmd.From(New TFrom("Inv_Despacho_Detalle", "D", True))

@@ -25,14 +25,14 @@ Partial Public Class TPrefacProforma
             xQry.Top = 1
             xQry.Selected(New TField("A", "Articulo_Id"))
             xQry.From(New TFrom("Pv_Prefactura_Web", "A", True))
-            xQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-            xQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Suc_Id))
-            xQry.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Usuario_Id))
-            xQry.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Cliente_Id))
+            xQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            xQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            xQry.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
+            xQry.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_Id))
             ' Top 1 with descending Fecha_Actualizacion returns only the most recently updated
             ' article for this company, branch, user and customer. No match still returns True
             ' with an empty table.
-            xQry.OrdenBy("A", "Fecha_Actualizacion", TipoOrden.Descending)
+            xQry.OrdenBy("A", "Fecha_Actualizacion", TipoOrden.Descendente)
 
             If xQry.Open Then
                 ' The previous data is cleared only after a successful query, so a failed
@@ -127,8 +127,8 @@ Partial Public Class TPrefacProforma
         xSQL.From(New TFrom("PV_" & _Cols.Tipo.ToString & "_Encabezado", "A", True))
         ' Numbering is per company and branch: the next number is that branch's highest
         ' existing id plus one. For example, a maximum of 41 gives 42.
-        xSQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-        xSQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Suc_Id))
+        xSQL.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        xSQL.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
         If xSQL.Open Then
             ' With no rows for the branch, MAX returns DBNull and numbering starts at 1.
@@ -163,9 +163,9 @@ Partial Public Class TPrefacProforma
                 ' "AP" and unlinking it from the pre-invoice with Prefactura_Id 0.
                 xTrans.SetValue("Proforma_Estado", New TValue("AP"))
                 xTrans.SetValue("Prefactura_Id", New TValue(0))
-                xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-                xTrans.Where(New TField("Suc_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Suc_Id))
-                xTrans.Where(New TField("Proforma_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Proforma_Id))
+                xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                xTrans.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                xTrans.Where(New TField("Proforma_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proforma_Id))
 
                 If xTrans.Execute Then
                     Return True
@@ -201,9 +201,9 @@ Partial Public Class TPrefacProforma
                 ' this pre-invoice. Prefactura_Id must already be set.
                 xTrans.SetValue("Proforma_Estado", New TValue("UT"))
                 xTrans.SetValue("Prefactura_Id", New TValue(_Cols.Prefactura_Id))
-                xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-                xTrans.Where(New TField("Suc_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Suc_Id))
-                xTrans.Where(New TField("Proforma_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Proforma_Id))
+                xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                xTrans.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                xTrans.Where(New TField("Proforma_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proforma_Id))
 
                 If xTrans.Execute Then
                     Return True
@@ -275,12 +275,12 @@ Partial Public Class TPrefacProforma
             xqry.Selected(New TField("A", "Email_Html", "Html"))
             xqry.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             xqry.From(New TFrom("EsquemaEmail", "A", True))
-            xqry.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.oIgual, New TValue(_Esquema_Email_Prefactura))
+            xqry.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(_Esquema_Email_Prefactura))
             ' Section, then position, fixes the order in which fragments are concatenated:
             ' header (1), then detail (2), then footer (3). Rows with any other section number
             ' are skipped.
-            xqry.OrdenBy("A", "Email_Seccion", TipoOrden.Ascending)
-            xqry.OrdenBy("A", "Email_Posicion", TipoOrden.Ascending)
+            xqry.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            xqry.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
 
             If xqry.Open Then
                 If xqry.RowCount > 0 Then
@@ -481,9 +481,9 @@ Partial Public Class TPrefacProforma
             xTrans.SetValue("Prefactura_Id", New TValue(_Cols.Prefactura_Id))
             ' The repair is matched by company, workshop and repair id, with no branch filter.
             ' Unlike the quotation updates, this runs even when the ids are zero.
-            xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-            xTrans.Where(New TField("Taller_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Taller_Id))
-            xTrans.Where(New TField("Reparacion_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Reparacion_Id))
+            xTrans.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            xTrans.Where(New TField("Taller_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Taller_Id))
+            xTrans.Where(New TField("Reparacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Reparacion_Id))
 
             If xTrans.Execute Then
                 Return True

@@ -402,7 +402,7 @@ Partial Public Class TPrefacProforma
             ' lines of the same article are added up, so two lines of 4 with 6 free are listed. An
             ' article with no Articulo_x_Bodega row in this warehouse fails the B conditions and
             ' is never listed.
-            Info.Where(New TField("", "(Select Sum(X.Cantidad) From Pv_Prefactura_Web X Where X.Emp_Id = A.Emp_Id And X.Suc_Id = A.Suc_Id And X.Usuario_Id = A.Usuario_Id And X.Cliente_Id = A.Cliente_Id And X.Articulo_Id = A.Articulo_Id)"), OperadoresFiltros.MayorQ, xAxB_Existencia)
+            Info.Where(New TField("", "(Select Sum(X.Cantidad) From Pv_Prefactura_Web X Where X.Emp_Id = A.Emp_Id And X.Suc_Id = A.Suc_Id And X.Usuario_Id = A.Usuario_Id And X.Cliente_Id = A.Cliente_Id And X.Articulo_Id = A.Articulo_Id)"), OperadoresFiltros.Mayor, xAxB_Existencia)
 
             ' True with zero rows means every draft line is covered by stock. False means only
             ' that the query failed.

@@ -19,7 +19,7 @@ Partial Public Class TBancos
                 vSel.Selected(New TField("A", "Banco_Id"))
                 vSel.Selected(New TField("A", "Banco_Nombre"))
                 vSel.From(New TFrom("Banco", "A", True))
-                vSel.OrdenBy(New TField("A", "Banco_Nombre"), TipoOrden._ASC)
+                vSel.OrdenBy(New TField("A", "Banco_Nombre"), TipoOrden.Ascendente)
                 If vSel.Open Then
                     rDatos = New DataSet
                     rDatos.Tables.Add(vSel.Data)

@@ -918,11 +918,11 @@ Public Class TSincronizacion
             With lQuery
                 .Selected(New TField("Bitacora_Id"))
                 .From(New AccesoDatos.TFrom("Monedero_Bitacora_Acum", True))
-                .Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(pEmp_Id))
-                .Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(pTipoDoc_Id))
-                .Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(pSuc_Id))
-                .Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(pCaja_Id))
-                .Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(pFactura_Id))
+                .Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pTipoDoc_Id))
+                .Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pCaja_Id))
+                .Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pFactura_Id))
                 'Ejecutar la consulta.
                 If .Open = False Then Throw New Exception(.MSG_Error)
                 ' When no bitácora row matches the five-part key, nothing is updated and the
@@ -946,8 +946,8 @@ Public Class TSincronizacion
                         ' Computed in SQL as Bitacora_Num_Intentos + 1 on both outcomes, so
                         ' the column counts every attempt. For example, a row at 2 becomes 3
                         ' whether this attempt succeeded or failed.
-                        .SetValue("Bitacora_Num_Intentos", New WELVAVEX.AccesoDatos.TExpOperation(New TField("Bitacora_Num_Intentos"), AccesoDatos.OperacionExp.opSuma, New WELVAVEX.AccesoDatos.TValue(1)))
-                        .Where(New TField("Bitacora_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(lBitacora_Id))
+                        .SetValue("Bitacora_Num_Intentos", New WELVAVEX.AccesoDatos.TExpOperation(New TField("Bitacora_Num_Intentos"), AccesoDatos.OperacionExp.Suma, New WELVAVEX.AccesoDatos.TValue(1)))
+                        .Where(New TField("Bitacora_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(lBitacora_Id))
                         If .Execute = False Then Throw New Exception(.MSG_Error)
                     End With
                 End If

@@ -179,7 +179,7 @@ Public Class TCXCAgente
             If Param.TipoFiltro = TParam.Valor Then
                 ' The filter applies only when TipoFiltro is TParam.Valor. Otherwise every agent
                 ' of the company is listed.
-                Q_Agente.Where(New TField("A", "Nombre + A.Codigo"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Q_Agente.Where(New TField("A", "Nombre + A.Codigo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Q_Agente.Open Then
@@ -217,7 +217,7 @@ Public Class TCXCAgente
             If Param.TipoFiltro = TParam.Valor Then
                 ' convert(varchar) turns the numeric ID into text, so + joins strings and one
                 ' search text matches the name or the ID.
-                Q_Agente.Where(New TField("A", "Vendedor_Nombre_Completo + convert(varchar,A.Vendedor_Id)"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Q_Agente.Where(New TField("A", "Vendedor_Nombre_Completo + convert(varchar,A.Vendedor_Id)"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Q_Agente.Open Then

@@ -256,7 +256,7 @@ Public Class TCXCCliente
             If Param.TipoFiltro = TParam.Nombre Then
                 ' Name and number are concatenated before the contains test, so the text can match
                 ' either one.
-                pSql.Where(New TField("A", "Nombre + A.Numero"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                pSql.Where(New TField("A", "Nombre + A.Numero"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If pSql.Open Then
@@ -294,7 +294,7 @@ Public Class TCXCCliente
             pSql.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                pSql.Where(New TField("A", "Cliente_Nombre + A.Codigo_Interfaz"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                pSql.Where(New TField("A", "Cliente_Nombre + A.Codigo_Interfaz"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If pSql.Open Then
@@ -453,8 +453,8 @@ Public Class TCXCCliente
             pSql.ResultData = True
             pSql.SpName = "CXC_SigContador_LDCOM"
 
-            pSql.Param(New TValue(pCadena_Id), TTipoParamSP.Entrada)
-            pSql.Param(New TValue(pLlave), TTipoParamSP.Entrada)
+            pSql.Param(New TValue(pCadena_Id), TTipoParamSP.Input)
+            pSql.Param(New TValue(pLlave), TTipoParamSP.Input)
 
             If (pSql.Execute()) Then
                 Return pSql.Data.Rows(0)("Valor")

@@ -120,10 +120,10 @@ Public Class TCXCFacturas
             ' moment is used rather than a value read earlier. A balance of 1500 with Monto 250
             ' becomes 1750.
             mCmd2.SetValue("Saldo_Acreedor", New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Suma, New TValue(_Cols.Monto)))
-            mCmd2.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
+            mCmd2.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             ' Cliente must already be the ID set by Obtener_Cliente_CXC, which is why
             ' Insertar_Factura_CxC runs that lookup before Insert.
-            mCmd2.Where(New TField("ID"), OperadoresFiltros.IgualQue, New TValue(_Cols.Cliente))
+            mCmd2.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente))
             If Not mCmd2.Execute Then
                 Throw New Exception(mCmd2.MSG_Error)
             End If
@@ -183,9 +183,9 @@ Public Class TCXCFacturas
             ' The key columns appear only in the filter, never in the SET list, so this cannot
             ' move an invoice to another key. Detail lines and the Saldo_Acreedor added by Insert
             ' are left as they are.
-            mCmd.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            mCmd.Where(New TField("Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
-            mCmd.Where(New TField("Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Numero))
+            mCmd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            mCmd.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            mCmd.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If mCmd.Execute Then
                 Return True
@@ -209,9 +209,9 @@ Public Class TCXCFacturas
             mCmd.Table = "CxC_Facturas"
             ' Only the header row is deleted. Its cxc_DetalleFactCuentas lines and the amount
             ' Insert added to Saldo_Acreedor are not touched here.
-            mCmd.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            mCmd.Where(New TField("Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
-            mCmd.Where(New TField("Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Numero))
+            mCmd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            mCmd.Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            mCmd.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If mCmd.Execute Then
                 Return True
@@ -270,9 +270,9 @@ Public Class TCXCFacturas
             mCmd.Selected(New TField("A", "Fecha_Actualizacion"))
 
             mCmd.From(New TFrom("CxC_Facturas", "A", True))
-            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            mCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
-            mCmd.Where(New TField("A", "Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Numero))
+            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            mCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            mCmd.Where(New TField("A", "Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If mCmd.Open Then
                 ' Returns True only when the key matches a row, which is then loaded into _Cols.
@@ -346,9 +346,9 @@ Public Class TCXCFacturas
             mCmd.Selected(New TField("A", "Fecha_Actualizacion"))
 
             mCmd.From(New TFrom("CxC_Facturas", "A", True))
-            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            mCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
-            mCmd.Where(New TField("A", "Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Numero))
+            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            mCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            mCmd.Where(New TField("A", "Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Numero))
 
             If mCmd.Open Then
                 ' Unlike ListKey, this returns True even when nothing matches, and an empty result
@@ -408,7 +408,7 @@ Public Class TCXCFacturas
             mCmd.Selected(New TField("A", "Parametro_Valor"))
 
             mCmd.From(New TFrom("cxc_Parametros_Pantalla", "A", True))
-            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.IgualQue, New TValue(pEmpresa))
+            mCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
             ' Loads every Parametro_Nombre and Parametro_Valor row of the company into Data,
             ' replacing what was there, and leaves _Cols alone. No rows still returns True with
@@ -483,11 +483,11 @@ Public Class TCXCFacturas
     Protected Overrides Function GetNext_Identity() As Long
         Dim miCmd As New TQuery(_Transaccion.Conexion)
 
-        miCmd.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Numeric), "Maximo"))
+        miCmd.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Float), "Maximo"))
         miCmd.From(New TFrom("CxC_Facturas", "A", True))
-        miCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-        miCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.IgualQue, New TValue(_Cols.Tipo))
-        miCmd.Where(New TField("ISNUMERIC(A.Numero)"), OperadoresFiltros.IgualQue, New TValue(1))
+        miCmd.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+        miCmd.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+        miCmd.Where(New TField("ISNUMERIC(A.Numero)"), OperadoresFiltros.Igual, New TValue(1))
 
         If miCmd.Open Then
             ' MAX over no rows comes back as NULL, so the first number of an Empresa and Tipo
@@ -512,8 +512,8 @@ Public Class TCXCFacturas
             'Buscamos el id de la cuenta en catalogo para Grabar
             miCmd.Selected(New TField("ID"))
             miCmd.From(New TFrom("Catalogo", True))
-            miCmd.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            miCmd.Where(New TField("Cuenta"), OperadoresFiltros.IgualQue, New TValue(x.Item("Cuenta")))
+            miCmd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            miCmd.Where(New TField("Cuenta"), OperadoresFiltros.Igual, New TValue(x.Item("Cuenta")))
 
             If miCmd.Open Then
                 If miCmd.RowCount > 0 Then
@@ -543,8 +543,8 @@ Public Class TCXCFacturas
             mCmd.Selected(New TField("ID"))
             mCmd.Selected(New TField("Plazo"))
             mCmd.From(New TFrom("cxc_clientes", True))
-            mCmd.Where(New TField("Empresa"), OperadoresFiltros.IgualQue, New TValue(_Cols.Empresa))
-            mCmd.Where(New TField("Numero"), OperadoresFiltros.IgualQue, New TValue(_Cols.Cliente))
+            mCmd.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
+            mCmd.Where(New TField("Numero"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente))
 
             If mCmd.Open Then
                 If mCmd.RowCount > 0 Then

@@ -131,7 +131,7 @@ Public Class TCXCNotas
             ' to the second constructor. With the first constructor that field is Nothing, so
             ' the call throws and Insert rolls back and returns False.
             Up.Table = "cxc_Clientes"
-            Up.SetValue("Saldo_Acreedor", New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Sumar, New TValue(_Cols.Monto)))
+            Up.SetValue("Saldo_Acreedor", New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Suma, New TValue(_Cols.Monto)))
             Up.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             Up.Where(New TField("ID"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente))
             If Not Up.Execute Then
@@ -735,7 +735,7 @@ Public Class TCXCNotas
             Up.Table = "cxc_Clientes"
             ' The credit is added inside the statement as Saldo_Acreedor plus Monto, not read
             ' and written back here.
-            Up.SetValue("Saldo_Acreedor", New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Sumar, New TValue(_Cols.Monto)))
+            Up.SetValue("Saldo_Acreedor", New TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Suma, New TValue(_Cols.Monto)))
             Up.SetValue("Fecha_UltPago", New TValue(Now))
             Up.SetValue("Fecha_UltMovi", New TValue(Now))
             Up.Where(New TField("Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
@@ -899,7 +899,7 @@ Public Class TCXCNotas
 
         Dim Q As TQuery
         Q = New TQuery(_Transaccion.Conexion)
-        Q.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Numeric), "Maximo"))
+        Q.Selected(New TMax(New TCast(New TField("A", "Numero"), TypeField.Float), "Maximo"))
         Q.From(New TFrom("CxC_Notas", "A", True))
         Q.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
         Q.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))

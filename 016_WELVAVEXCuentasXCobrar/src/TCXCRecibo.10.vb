@@ -42,9 +42,9 @@ Partial Public Class TCXCRecibo
                     ' Card lines split Total using the rates configured for this company, card and
                     ' authorizer. With Total 1000, commission 3 and withholding 2, this gives
                     ' Comision 30, Retencion 20 and Monto 950. The three always add back to Total.
-                    Query.Selected(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Multiplicacion, New TField("T", "AxT_Comision ")), OperacionExp.Division, New TValue(100.0), "Comision"))
-                    Query.Selected(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Multiplicacion, New TField("T", "AxT_Retension ")), OperacionExp.Division, New TValue(100.0), "Retencion"))
-                    Query.Selected(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Resta, New TExpOperation(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Multiplicacion, New TField("T", "AxT_Comision ")), OperacionExp.Division, New TValue(100.0)), OperacionExp.Suma, New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Multiplicacion, New TField("T", "AxT_Retension ")), OperacionExp.Division, New TValue(100.0))), "Monto"))
+                    Query.Selected(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Mult, New TField("T", "AxT_Comision ")), OperacionExp.Div, New TValue(100.0), "Comision"))
+                    Query.Selected(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Mult, New TField("T", "AxT_Retension ")), OperacionExp.Div, New TValue(100.0), "Retencion"))
+                    Query.Selected(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Resta, New TExpOperation(New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Mult, New TField("T", "AxT_Comision ")), OperacionExp.Div, New TValue(100.0)), OperacionExp.Suma, New TExpOperation(New TExpOperation(New TValue(Dr.Item("Total")), OperacionExp.Mult, New TField("T", "AxT_Retension ")), OperacionExp.Div, New TValue(100.0))), "Monto"))
                     Query.From(New TFrom("Autorizador_X_Tarjeta", "T"))
                     Query.Where(New TField("T", "Emp_Id"), New TValue(_Cols.Emp_Id))
                     Query.Where(New TField("T", "Tarjeta_Id"), New TValue(Tarjeta))
@@ -122,7 +122,7 @@ Partial Public Class TCXCRecibo
             Query.Where(New TField("Emp_Id"), New TValue(_Cols.Emp_Id))
             Query.Where(New TField("Suc_Id"), New TValue(_Cols.Sucursal))
             Query.Where(New TField("Asiento_Tipo"), New TValue("GENERAL"))
-            Query.Where(New TField("Asiento_Cuenta_Id"), OperadoresFiltros.[In], New TValue(Cuenta))
+            Query.Where(New TField("Asiento_Cuenta_Id"), OperadoresFiltros.En, New TValue(Cuenta))
 
             If Query.Open() Then
                 If Query.RowCount > 0 Then

@@ -212,8 +212,8 @@ Partial Public Class TCXCRecibo
             Dim Solicutisp As New TStoreProcedure(_Transaccion_FAS.Conexion)
             ' Parameters are passed by position: company first, then customer.
             Solicutisp.SpName = "CXC_CierreCtesVencidosXCliente"
-            Solicutisp.Param(New TValue(_Cols.Empresa), TTipoParamSP.Entrada)
-            Solicutisp.Param(New TValue(_Cols.Cliente), TTipoParamSP.Entrada)
+            Solicutisp.Param(New TValue(_Cols.Empresa), TTipoParamSP.Input)
+            Solicutisp.Param(New TValue(_Cols.Cliente), TTipoParamSP.Input)
 
             If Not Solicutisp.Execute() Then
                 Save_Msg(Me, Solicutisp.MSG_Error, "Cliente_FacturasVencidas")

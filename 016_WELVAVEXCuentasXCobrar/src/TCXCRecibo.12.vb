@@ -119,7 +119,7 @@ Partial Public Class TCXCRecibo
 
         With _Query
             ' The cast makes MAX compare Recibo_id as a number instead of by its stored type.
-            .Selected(New TMax(New TCast(New TField("A", "Recibo_id"), TypeField.numeric), "Maximo"))
+            .Selected(New TMax(New TCast(New TField("A", "Recibo_id"), TypeField.Float), "Maximo"))
             .From(New TFrom("CxC_Recibo", "A", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sucursal))
@@ -334,17 +334,17 @@ Partial Public Class TCXCRecibo
                     Dim SP As New TStoreProcedure(_Transaccion_FAS.Conexion)
                     With SP
                         .SpName = "CXC_Mora_Pago"
-                        .Param(New TValue(_Cols.Empresa), TTipoParamSP.Entrada)
-                        .Param(New TValue(_rowPago("TipoDoc")), TTipoParamSP.Entrada)
-                        .Param(New TValue(_rowPago("Numero")), TTipoParamSP.Entrada)
+                        .Param(New TValue(_Cols.Empresa), TTipoParamSP.Input)
+                        .Param(New TValue(_rowPago("TipoDoc")), TTipoParamSP.Input)
+                        .Param(New TValue(_rowPago("Numero")), TTipoParamSP.Input)
                         ' This uses the same literal 2 and receipt number as the parent pair
                         ' written in Insertar_DetalleDocumentos_Mora.
-                        .Param(New TValue(2), TTipoParamSP.Entrada)
-                        .Param(New TValue(_Cols.Numero), TTipoParamSP.Entrada)
-                        .Param(New TValue("C"), TTipoParamSP.Entrada)
-                        .Param(New TValue(_rowPago("Mora")), TTipoParamSP.Entrada)
-                        .Param(New TValue(pAbonoCapital), TTipoParamSP.Entrada)
-                        .Param(New TValue(pAbonoMora), TTipoParamSP.Entrada)
+                        .Param(New TValue(2), TTipoParamSP.Input)
+                        .Param(New TValue(_Cols.Numero), TTipoParamSP.Input)
+                        .Param(New TValue("C"), TTipoParamSP.Input)
+                        .Param(New TValue(_rowPago("Mora")), TTipoParamSP.Input)
+                        .Param(New TValue(pAbonoCapital), TTipoParamSP.Input)
+                        .Param(New TValue(pAbonoMora), TTipoParamSP.Input)
                         ' A failure stops the loop, but procedure calls for earlier rows have
                         ' already executed.
                         If Not .Execute Then

@@ -33,14 +33,14 @@ Partial Public Class TCXCRecibo
             ' Join and Join3 are shared by both queries, so changing a join condition changes
             ' invoices and notes alike.
             Dim Join = New TJoin(TTipoJoin.FULL, "cxc_DetalleDocumentos", "C", True)
-            Join.Where(New TField("C", "id_empresa"), OperadoresFiltros._Igual, New TField("A", "Empresa"))
-            Join.Where(New TField("C", "TipoDocDetalle"), OperadoresFiltros._Igual, New TField("A", "Tipo"))
-            Join.Where(New TField("C", "NumDocDetalle"), OperadoresFiltros._Igual, New TField("A", "Numero"))
-            Join.Where(New TField("C", "TipoDocPadre"), OperadoresFiltros._Igual, New TValue(3))
+            Join.Where(New TField("C", "id_empresa"), OperadoresFiltros.Igual, New TField("A", "Empresa"))
+            Join.Where(New TField("C", "TipoDocDetalle"), OperadoresFiltros.Igual, New TField("A", "Tipo"))
+            Join.Where(New TField("C", "NumDocDetalle"), OperadoresFiltros.Igual, New TField("A", "Numero"))
+            Join.Where(New TField("C", "TipoDocPadre"), OperadoresFiltros.Igual, New TValue(3))
 
             Dim Join3 = New TJoin(TTipoJoin.FULL, "cxc_tramites", "D", True)
-            Join3.Where(New TField("D", "Empresa"), OperadoresFiltros._Igual, New TField("A", "Empresa"))
-            Join3.Where(New TField("D", "tramite"), OperadoresFiltros._Igual, New TField("A", "tramite"))
+            Join3.Where(New TField("D", "Empresa"), OperadoresFiltros.Igual, New TField("A", "Empresa"))
+            Join3.Where(New TField("D", "tramite"), OperadoresFiltros.Igual, New TField("A", "tramite"))
 
             ' Mora and Mora_nuevo share one formula so both start out equal; the caller can then
             ' change Mora_nuevo and still compare it with the original Mora.
@@ -60,17 +60,17 @@ Partial Public Class TCXCRecibo
             Sql.Selected(New TField("A", "Moneda"))
             Sql.Selected(New TField("B", "Nombre_Corto", "Moneda_Nombre"))
             Sql.Selected(New TField("A", "Contado"))
-            Sql.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField._Decimal, "Porc_Pronto_Pago"))
-            Sql.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField._Decimal, "Monto_Pronto_Pago"))
+            Sql.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField.Float, "Porc_Pronto_Pago"))
+            Sql.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField.Float, "Monto_Pronto_Pago"))
             Sql.Selected(New TField("A", "Monto"))
             Sql.Selected(New TField("A", "subtotal"))
             Sql.Selected(New TField("A", "Cobro_capital"))
             ' Saldo_nuevo adds the unpaid late fee to the balance, e.g. Saldo 100, Mora_Calculada
             ' 15, Mora_Pagada 5 gives 110.
             Sql.Selected(New TExpOperation(New TField("A", "Saldo"), OperacionExp.Suma, OperadorMora1, "Saldo_nuevo"))
-            Sql.Selected(New TCast(New TValue(0, "Abono"), TypeField._Decimal, "Abono"))
-            Sql.Selected(New TCast(New TValue(0, "TipoCambio"), TypeField._Decimal, "TipoCambio"))
-            Sql.Selected(New TCast(New TField("A", "Concepto"), TypeField._texto, "Concepto"))
+            Sql.Selected(New TCast(New TValue(0, "Abono"), TypeField.Float, "Abono"))
+            Sql.Selected(New TCast(New TValue(0, "TipoCambio"), TypeField.Float, "TipoCambio"))
+            Sql.Selected(New TCast(New TField("A", "Concepto"), TypeField.Varchar, "Concepto"))
             Sql.Selected(nCase)
             Sql.Selected(OperadorMora1)
             Sql.Selected(OperadorMora2)
@@ -81,18 +81,18 @@ Partial Public Class TCXCRecibo
             Sql.From(New TFrom("cxc_Facturas", "A", True))
             Sql.From(Join)
             Sql.From(Join3)
-            Sql.Where(New TField("A", "Moneda"), OperadoresFiltros._Igual, New TField("B", "ID"))
-            Sql.Where(New TField("A", "Empresa"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Sql.Where(New TField("A", "Cliente"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
-            Sql.Where(New TField("A", "Estado"), OperadoresFiltros._enConjunto, New TConjunto("1, 3"))
+            Sql.Where(New TField("A", "Moneda"), OperadoresFiltros.Igual, New TField("B", "ID"))
+            Sql.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where(New TField("A", "Cliente"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
+            Sql.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("1, 3"))
             ' The balance is rounded to 2 decimals first, so leftovers such as 0.004 count as paid
             ' and the document is not listed.
-            Sql.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros._noIgual, New TValue(0))
-            Sql.Where(New TField("A", "STATE"), OperadoresFiltros._Igual, New TValue(0))
-            Sql.Where(New TField("A", "pendiente"), OperadoresFiltros._Igual, New TValue(0))
+            Sql.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros.Diferente, New TValue(0))
+            Sql.Where(New TField("A", "STATE"), OperadoresFiltros.Igual, New TValue(0))
+            Sql.Where(New TField("A", "pendiente"), OperadoresFiltros.Igual, New TValue(0))
             ' A document qualifies when it has no procedure (-1) or when its procedure is applied.
-            Sql.WhereOR(New TField("A", "Tramite"), OperadoresFiltros._Igual, New TValue(-1))
-            Sql.WhereOR(New TField("D", "Aplicado"), OperadoresFiltros._Igual, New TValue(1))
+            Sql.WhereOR(New TField("A", "Tramite"), OperadoresFiltros.Igual, New TValue(-1))
+            Sql.WhereOR(New TField("D", "Aplicado"), OperadoresFiltros.Igual, New TValue(1))
 
 
             SqlN = New TQuery(_Transaccion.Conexion)
@@ -112,15 +112,15 @@ Partial Public Class TCXCRecibo
             ' The union needs the same number and order of columns as the invoice query, so
             ' constants fill the columns that notes lack; Cobro_capital takes CreacionLocal here.
             SqlN.Selected(New TValue(0, "Contado"))
-            SqlN.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField._Decimal, "Porc_Pronto_Pago"))
-            SqlN.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField._Decimal, "Monto_Pronto_Pago"))
+            SqlN.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField.Float, "Porc_Pronto_Pago"))
+            SqlN.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField.Float, "Monto_Pronto_Pago"))
             SqlN.Selected(New TField("A", "Monto"))
             SqlN.Selected(New TValue(0, "subtotal"))
             SqlN.Selected(New TField("A", "CreacionLocal", "Cobro_capital"))
             SqlN.Selected(New TField("A", "Saldo", "Saldo_nuevo"))
             SqlN.Selected(New TValue(0, "Abono"))
             SqlN.Selected(New TValue(0, "TipoCambio"))
-            SqlN.Selected(New TCast(New TField("A", "Concepto"), TypeField._texto, "Concepto"))
+            SqlN.Selected(New TCast(New TField("A", "Concepto"), TypeField.Varchar, "Concepto"))
             SqlN.Selected(nCase)
             ' Notes carry no late fee, so Mora and Mora_Nuevo are fixed at zero.
             SqlN.Selected(New TValue("0", "Mora"))
@@ -134,18 +134,18 @@ Partial Public Class TCXCRecibo
             SqlN.From(New TFrom("cxc_Notas", "A", True))
             SqlN.From(Join)
             SqlN.From(Join3)
-            SqlN.Where(New TField("A", "Moneda"), OperadoresFiltros._Igual, New TField("B", "ID"))
-            SqlN.Where(New TField("A", "Empresa"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            SqlN.Where(New TField("A", "Cliente"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
+            SqlN.Where(New TField("A", "Moneda"), OperadoresFiltros.Igual, New TField("B", "ID"))
+            SqlN.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            SqlN.Where(New TField("A", "Cliente"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
             ' Only notes of Tipo 4 are listed.
-            SqlN.Where(New TField("A", "Tipo"), OperadoresFiltros._Igual, New TValue(4))
+            SqlN.Where(New TField("A", "Tipo"), OperadoresFiltros.Igual, New TValue(4))
             ' Notes are accepted in Estado 1 or 3, as invoices are.
-            SqlN.Where(New TField("A", "Estado"), OperadoresFiltros._enConjunto, New TConjunto("1, 3"))
+            SqlN.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("1, 3"))
 
-            SqlN.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros._noIgual, New TValue(0))
-            SqlN.Where(New TField("A", "pendiente"), OperadoresFiltros._Igual, New TValue(0))
-            SqlN.WhereOR(New TField("A", "Tramite"), OperadoresFiltros._Igual, New TValue(-1))
-            SqlN.WhereOR(New TField("D", "Aplicado"), OperadoresFiltros._Igual, New TValue(1))
+            SqlN.Where(New TRound(New TField("A", "Saldo"), 2, "Saldo"), OperadoresFiltros.Diferente, New TValue(0))
+            SqlN.Where(New TField("A", "pendiente"), OperadoresFiltros.Igual, New TValue(0))
+            SqlN.WhereOR(New TField("A", "Tramite"), OperadoresFiltros.Igual, New TValue(-1))
+            SqlN.WhereOR(New TField("D", "Aplicado"), OperadoresFiltros.Igual, New TValue(1))
 
             ' Rows come back ordered by Fecha, then Numero.
             SqlN.OrdenBy(New TField("Fecha"), TipoOrden.Ascendente)
@@ -195,17 +195,17 @@ Partial Public Class TCXCRecibo
             Sql.Selected(New TField("B", "Moneda_id", "Moneda"))
             Sql.Selected(New TField("B", "Moneda_Simbolo", "Moneda_Nombre"))
             Sql.Selected(New TValue(0, "Contado"))
-            Sql.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField._Decimal, "Porc_Pronto_Pago"))
-            Sql.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField._Decimal, "Monto_Pronto_Pago"))
+            Sql.Selected(New TCast(New TValue(0, "Porc_Pronto_Pago"), TypeField.Float, "Porc_Pronto_Pago"))
+            Sql.Selected(New TCast(New TValue(0, "Monto_Pronto_Pago"), TypeField.Float, "Monto_Pronto_Pago"))
             Sql.Selected(New TField("A", "DxC_Monto", "Monto"))
             Sql.Selected(New TField("A", "DxC_Monto", "subtotal"))
             Sql.Selected(New TValue(0, "Cobro_capital"))
             ' Saldo_nuevo is DxC_Saldo plus DxC_Mora, e.g. 200 + 12 = 212.
             Sql.Selected(New TExpOperation(New TField("A", "DxC_Saldo"), OperacionExp.Suma, New TField("A", "DxC_Mora"), "Saldo_nuevo"))
 
-            Sql.Selected(New TCast(New TValue(0, "Abono"), TypeField._Decimal, "Abono"))
-            Sql.Selected(New TCast(New TValue(0, "TipoCambio"), TypeField._Decimal, "TipoCambio"))
-            Sql.Selected(New TCast(New TField("A", "DxC_Concepto", "Concepto"), TypeField._texto, "Concepto"))
+            Sql.Selected(New TCast(New TValue(0, "Abono"), TypeField.Float, "Abono"))
+            Sql.Selected(New TCast(New TValue(0, "TipoCambio"), TypeField.Float, "TipoCambio"))
+            Sql.Selected(New TCast(New TField("A", "DxC_Concepto", "Concepto"), TypeField.Varchar, "Concepto"))
 
             Sql.Selected(New TField("A", "DxC_PoseeNC", "NC"))
             Sql.Selected(New TField("A", "DxC_Mora", "Mora"))
@@ -222,14 +222,14 @@ Partial Public Class TCXCRecibo
             Sql.From(New TFrom("SAP_Documento_x_Cliente", "A", True))
             Sql.From(New TFrom("Cliente", "C", True))
 
-            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Sql.Where(New TField("A", "DxC_Moneda"), OperadoresFiltros._Igual, New TField("B", "Codigo_Interfaz"))
-            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            Sql.Where(New TField("A", "Cliente_id"), OperadoresFiltros._Igual, New TField("C", "Codigo_Interfaz"))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Sql.Where(New TField("A", "DxC_Moneda"), OperadoresFiltros.Igual, New TField("B", "Codigo_Interfaz"))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Sql.Where(New TField("A", "Cliente_id"), OperadoresFiltros.Igual, New TField("C", "Codigo_Interfaz"))
             ' Param.Empresa filters on Cadena_id, and Param.Cliente is the internal Cliente_id,
             ' not the interface code.
-            Sql.Where(New TField("A", "Cadena_id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Sql.Where(New TField("C", "Cliente_id"), OperadoresFiltros._Igual, New TValue(Param.Cliente))
+            Sql.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where(New TField("C", "Cliente_id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
 
 
             If (Sql.Open()) Then
@@ -261,8 +261,8 @@ Partial Public Class TCXCRecibo
 
             Sql.Selected(New TField("A", "value"))
             Sql.From(New TFrom("cxc_Contadores", "A", True))
-            Sql.Where(New TField("A", "Nombre"), OperadoresFiltros._Igual, New TValue("TIPODOCU0002"))
-            Sql.Where(New TField("A", "Empresa"), OperadoresFiltros._Igual, New TValue(pEmpresa))
+            Sql.Where(New TField("A", "Nombre"), OperadoresFiltros.Igual, New TValue("TIPODOCU0002"))
+            Sql.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
             If (Sql.Open()) Then
                 If (Sql.RowCount > 0) Then

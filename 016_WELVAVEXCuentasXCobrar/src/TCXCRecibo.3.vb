@@ -411,7 +411,7 @@ Partial Public Class TCXCRecibo
             If Param.TipoFiltro = TParam.Numero Then
                 Qy.Where(New TField("A", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Fecha Then
-                Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
+                Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                 ' The upper bound is exclusive and one day past FechaHasta; for a midnight
                 ' FechaHasta the whole of its last day is included.
                 Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
@@ -419,7 +419,7 @@ Partial Public Class TCXCRecibo
                 ' The date range applies only when both ends are after the minimum date; otherwise
                 ' every receipt of the chosen clients matches.
                 If Param.FechaDesde.Date > "1900/01/01" And Param.FechaHasta.Date > "1900/01/01" Then
-                    Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
+                    Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                     Qy.Where(New TField("A", "Recibo_Fecha"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
                 End If
                 Qy.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(Param.Nombre))

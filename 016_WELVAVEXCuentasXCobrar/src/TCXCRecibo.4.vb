@@ -241,25 +241,25 @@ Partial Public Class TCXCRecibo
             Dim lExpOperation As New TExpOperation(New TField("CR", "Recibo_Monto"), OperacionExp.Resta, New TField("CR", "Recibo_Cambio_Efectivo"), "Monto_Cancelado")
 
             ' Inner join: a receipt whose client has no Cliente row returns no rows.
-            Dim lJoin1 As New TJoin(TTipoJoin.Inner_Join, "Cliente", "C", True)
+            Dim lJoin1 As New TJoin(TTipoJoin.Inner, "Cliente", "C", True)
             lJoin1.Where(New TField("CR", "Emp_Id"), Comparacion.Igual, New TField("C", "Emp_Id"))
             lJoin1.Where(New TField("CR", "Cliente_Id"), Comparacion.Igual, New TField("C", "Cliente_Id"))
 
             ' Left joins keep receipts that have no service link; their service and type
             ' columns come back NULL and are replaced by the fallbacks below.
-            Dim lJoin2 As New TJoin(TTipoJoin.Left_Join, "CxC_Recibo_ServExterno", "CRS", True)
+            Dim lJoin2 As New TJoin(TTipoJoin.Left, "CxC_Recibo_ServExterno", "CRS", True)
             lJoin2.Where(New TField("CR", "Emp_Id"), Comparacion.Igual, New TField("CRS", "Emp_Id"))
             lJoin2.Where(New TField("CR", "Suc_Id"), Comparacion.Igual, New TField("CRS", "Suc_Id"))
             lJoin2.Where(New TField("CR", "Caja_Id"), Comparacion.Igual, New TField("CRS", "Caja_Id"))
             lJoin2.Where(New TField("CR", "Recibo_Id"), Comparacion.Igual, New TField("CRS", "Recibo_Id"))
             lJoin2.Where(New TField("CR", "Tipo_Id"), Comparacion.Igual, New TField("CRS", "Tipo_Id"))
 
-            Dim lJoin3 As New TJoin(TTipoJoin.Left_Join, "Servicio_Externo", "SE", True)
+            Dim lJoin3 As New TJoin(TTipoJoin.Left, "Servicio_Externo", "SE", True)
             lJoin3.Where(New TField("CRS", "Emp_Id"), Comparacion.Igual, New TField("SE", "Emp_Id"))
             lJoin3.Where(New TField("CRS", "Autorizador_Id"), Comparacion.Igual, New TField("SE", "Autorizador_Id"))
             lJoin3.Where(New TField("CRS", "Servicio_Id"), Comparacion.Igual, New TField("SE", "Servicio_Id"))
 
-            Dim lJoin4 As New TJoin(TTipoJoin.Left_Join, "Servicio_Externo_Tipo", "SETi", True)
+            Dim lJoin4 As New TJoin(TTipoJoin.Left, "Servicio_Externo_Tipo", "SETi", True)
             lJoin4.Where(New TField("SE", "Emp_Id"), Comparacion.Igual, New TField("SETi", "Emp_Id"))
             lJoin4.Where(New TField("SE", "Servicio_Tipo"), Comparacion.Igual, New TField("SETi", "Tipo_Id"))
 

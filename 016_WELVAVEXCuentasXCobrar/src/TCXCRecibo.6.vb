@@ -57,36 +57,36 @@ Partial Public Class TCXCRecibo
 
                 ' All five key values in _Cols must be set before the call, because each one
                 ' filters the receipt.
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Empresa))
-                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Sucursal))
-                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Caja_ID))
-                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Numero))
-                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Tipo))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Tipo))
 
                 'Relaciones de Vendedor 
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TField("V", "Emp_Id"))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
                 ' The cashier printed is the receipt's collector. Since the join is plain
                 ' equality, a receipt whose Cobrador_id has no Vendedor row in the same company
                 ' returns no rows.
-                .Where(New TField("CCR", "Cobrador_id"), OperadoresFiltros._Igual, New TField("V", "Vendedor_Id"))
+                .Where(New TField("CCR", "Cobrador_id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
 
                 'Relaciones de Servicio Externo
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TField("RSE", "Emp_Id"))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TField("RSE", "Emp_Id"))
                 ' The service record is matched on the full five-part receipt key. These are the
                 ' same values InsertReciboServExterno writes.
-                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros._Igual, New TField("RSE", "Suc_Id"))
-                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros._Igual, New TField("RSE", "Caja_Id"))
-                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros._Igual, New TField("RSE", "Recibo_Id"))
-                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros._Igual, New TField("RSE", "Tipo_Id"))
+                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros.Igual, New TField("RSE", "Suc_Id"))
+                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros.Igual, New TField("RSE", "Caja_Id"))
+                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros.Igual, New TField("RSE", "Recibo_Id"))
+                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros.Igual, New TField("RSE", "Tipo_Id"))
 
-                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros._Igual, New TField("ATS", "Emp_Id"))
+                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros.Igual, New TField("ATS", "Emp_Id"))
                 ' The terminal is linked only by company and authorizer. Every matching
                 ' Autorizador_Servicio row yields a result row.
-                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros._Igual, New TField("ATS", "Autorizador_Id"))
+                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("ATS", "Autorizador_Id"))
 
-                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros._Igual, New TField("SE", "Emp_Id"))
-                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros._Igual, New TField("SE", "Autorizador_Id"))
-                .Where(New TField("RSE", "Servicio_Id"), OperadoresFiltros._Igual, New TField("SE", "Servicio_Id"))
+                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SE", "Autorizador_Id"))
+                .Where(New TField("RSE", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SE", "Servicio_Id"))
 
                 ' If the query fails to open, the error is thrown so the Catch logs it through
                 ' Save_Msg and returns False.
@@ -167,29 +167,29 @@ Partial Public Class TCXCRecibo
                 .From(New TFrom("Servicio_Externo", "SE", True))
 
 
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Empresa))
-                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Sucursal))
-                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Caja_ID))
-                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Numero))
-                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Tipo))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Tipo))
 
                 'Relaciones de Vendedor 
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TField("V", "Emp_Id"))
-                .Where(New TField("CCR", "Cobrador_id"), OperadoresFiltros._Igual, New TField("V", "Vendedor_Id"))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
+                .Where(New TField("CCR", "Cobrador_id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
 
                 'Relaciones de Servicio Externo
-                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros._Igual, New TField("RSE", "Emp_Id"))
-                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros._Igual, New TField("RSE", "Suc_Id"))
-                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros._Igual, New TField("RSE", "Caja_Id"))
-                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros._Igual, New TField("RSE", "Recibo_Id"))
-                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros._Igual, New TField("RSE", "Tipo_Id"))
+                .Where(New TField("CCR", "Emp_Id"), OperadoresFiltros.Igual, New TField("RSE", "Emp_Id"))
+                .Where(New TField("CCR", "Suc_Id"), OperadoresFiltros.Igual, New TField("RSE", "Suc_Id"))
+                .Where(New TField("CCR", "Caja_Id"), OperadoresFiltros.Igual, New TField("RSE", "Caja_Id"))
+                .Where(New TField("CCR", "Recibo_Id"), OperadoresFiltros.Igual, New TField("RSE", "Recibo_Id"))
+                .Where(New TField("CCR", "Tipo_Id"), OperadoresFiltros.Igual, New TField("RSE", "Tipo_Id"))
 
-                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros._Igual, New TField("ATS", "Emp_Id"))
-                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros._Igual, New TField("ATS", "Autorizador_Id"))
+                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros.Igual, New TField("ATS", "Emp_Id"))
+                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("ATS", "Autorizador_Id"))
 
-                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros._Igual, New TField("SE", "Emp_Id"))
-                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros._Igual, New TField("SE", "Autorizador_Id"))
-                .Where(New TField("RSE", "Servicio_Id"), OperadoresFiltros._Igual, New TField("SE", "Servicio_Id"))
+                .Where(New TField("RSE", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+                .Where(New TField("RSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SE", "Autorizador_Id"))
+                .Where(New TField("RSE", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SE", "Servicio_Id"))
 
                 If .Open Then
                     If .RowCount > 0 Then

@@ -35,12 +35,12 @@ Partial Public Class TCXCRecibo
             With QEstado
                 .Selected(New TField("CCR", "Recibo_Estado", "Estado"))
                 .From(New TFrom("CxC_Recibo", "CCR", True))
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Empresa))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Sucursal))
-                .Where(New TField("Caja_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Caja_ID))
-                .Where(New TField("Recibo_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Numero))
-                .Where(New TField("Tipo_Id"), OperadoresFiltros.opIgual, New TValue(3))
-                .Where(New TField("Recibo_Clase"), OperadoresFiltros.opIgual, New TValue(1))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                .Where(New TField("Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                .Where(New TField("Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
+                .Where(New TField("Recibo_Clase"), OperadoresFiltros.Igual, New TValue(1))
 
                 If .Open() Then
                     If .RowCount > 0 Then
@@ -73,12 +73,12 @@ Partial Public Class TCXCRecibo
                     ' These filters must match the state query above, including Tipo_Id 3 and
                     ' Recibo_Clase 1. Otherwise the row that was checked and the row that is
                     ' updated could differ.
-                    .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Empresa))
-                    .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Sucursal))
-                    .Where(New TField("Caja_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Caja_ID))
-                    .Where(New TField("Recibo_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Numero))
-                    .Where(New TField("Tipo_Id"), OperadoresFiltros.opIgual, New TValue(3))
-                    .Where(New TField("Recibo_Clase"), OperadoresFiltros.opIgual, New TValue(1))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                    .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                    .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                    .Where(New TField("Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                    .Where(New TField("Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
+                    .Where(New TField("Recibo_Clase"), OperadoresFiltros.Igual, New TValue(1))
                     If .Execute Then
 
                         Dim vUpdateCxC = New TUpdate(Me._Transaccion.Conexion)
@@ -88,11 +88,11 @@ Partial Public Class TCXCRecibo
                             .SetValue("pTipoMensaje", New TValue(0))
                             ' There is no Recibo_Clase filter here, so every external-service
                             ' row with this receipt key is reset.
-                            .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Empresa))
-                            .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Sucursal))
-                            .Where(New TField("Caja_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Caja_ID))
-                            .Where(New TField("Recibo_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Numero))
-                            .Where(New TField("Tipo_Id"), OperadoresFiltros.opIgual, New TValue(3))
+                            .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                            .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                            .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                            .Where(New TField("Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                            .Where(New TField("Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
 
                             If .Execute Then
 
@@ -157,34 +157,34 @@ Partial Public Class TCXCRecibo
                 .From(New TFrom("Servicio_Externo", "SE", True))
                 .From(New TFrom("Servicio_Externo_Tipo", "SETi", True))
                 .From(New TFrom("Cliente", "C", True))
-                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' This method filters by TTipoRecibo.CuentasXCobrar, while the keyed methods
                 ' use the literal 3.
-                .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.opIgual, New TValue(TTipoRecibo.CuentasXCobrar))
-                .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
-                .Where(New TField("CR", "Caja_Id"), OperadoresFiltros.opIgual, New TValue(Param.Caja))
+                .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(TTipoRecibo.CuentasXCobrar))
+                .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+                .Where(New TField("CR", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Param.Caja))
                 If Param.TipoFiltro = TParam.Codigo Then
-                    .Where(New TField("CR", "Recibo_Id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                    .Where(New TField("CR", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 Else
-                    .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.opMayorIgual, New TValue(Param.FechaDesde))
+                    .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                     ' The upper bound is exclusive and one day past FechaHasta, so the whole
                     ' last day is included. For example, if FechaHasta is midnight of day D,
                     ' the bound is less than midnight of day D+1, and a receipt at 23:59 on
                     ' day D still matches.
-                    .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.opMenor, New TValue(Param.FechaHasta.AddDays(1)))
+                    .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
                 End If
-                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.opIgual, New TField("CRS", "Emp_Id"))
-                .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.opIgual, New TField("CRS", "Suc_Id"))
-                .Where(New TField("CR", "Caja_Id"), OperadoresFiltros.opIgual, New TField("CRS", "Caja_Id"))
-                .Where(New TField("CR", "Recibo_Id"), OperadoresFiltros.opIgual, New TField("CRS", "Recibo_Id"))
-                .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.opIgual, New TField("CRS", "Tipo_Id"))
-                .Where(New TField("CRS", "Emp_Id"), OperadoresFiltros.opIgual, New TField("SE", "Emp_Id"))
-                .Where(New TField("CRS", "Autorizador_Id"), OperadoresFiltros.opIgual, New TField("SE", "Autorizador_Id"))
-                .Where(New TField("CRS", "Servicio_Id"), OperadoresFiltros.opIgual, New TField("SE", "Servicio_Id"))
-                .Where(New TField("SE", "Emp_Id"), OperadoresFiltros.opIgual, New TField("SETi", "Emp_Id"))
-                .Where(New TField("SE", "Servicio_Tipo"), OperadoresFiltros.opIgual, New TField("SETi", "Tipo_Id"))
-                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-                .Where(New TField("CR", "Cliente_Id"), OperadoresFiltros.opIgual, New TField("C", "Cliente_Id"))
+                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("CRS", "Emp_Id"))
+                .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.Igual, New TField("CRS", "Suc_Id"))
+                .Where(New TField("CR", "Caja_Id"), OperadoresFiltros.Igual, New TField("CRS", "Caja_Id"))
+                .Where(New TField("CR", "Recibo_Id"), OperadoresFiltros.Igual, New TField("CRS", "Recibo_Id"))
+                .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.Igual, New TField("CRS", "Tipo_Id"))
+                .Where(New TField("CRS", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+                .Where(New TField("CRS", "Autorizador_Id"), OperadoresFiltros.Igual, New TField("SE", "Autorizador_Id"))
+                .Where(New TField("CRS", "Servicio_Id"), OperadoresFiltros.Igual, New TField("SE", "Servicio_Id"))
+                .Where(New TField("SE", "Emp_Id"), OperadoresFiltros.Igual, New TField("SETi", "Emp_Id"))
+                .Where(New TField("SE", "Servicio_Tipo"), OperadoresFiltros.Igual, New TField("SETi", "Tipo_Id"))
+                .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("CR", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
                 If .Open Then
                     If .RowCount > 0 Then
                         Me._Eof = False
@@ -233,12 +233,12 @@ Partial Public Class TCXCRecibo
 
                 .From(New TFrom("CxC_Recibo", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Sucursal))
-                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Caja_ID))
-                .Where(New TField("A", "Recibo_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Numero))
-                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.opIgual, New TValue(3))
-                .Where(New TField("A", "Recibo_Clase"), OperadoresFiltros.opIgual, New TValue(1))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                .Where(New TField("A", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
+                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
+                .Where(New TField("A", "Recibo_Clase"), OperadoresFiltros.Igual, New TValue(1))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -292,16 +292,16 @@ Partial Public Class TCXCRecibo
                 .Selected(New TField("A", "Recibo_Servicio_Externo", "Servicio_Externo"))
                 .Selected(New TField("A", "Recibo_Moneda_Tipo_Cambio", "Moneda_Tipo_Cambio"))
                 .From(New TFrom("CxC_Recibo_ServExterno", "A", True))
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Sucursal))
-                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Caja_ID))
-                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.opIgual, New TValue(3))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Empresa))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Sucursal))
+                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_ID))
+                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
                 ' The link is matched on Recibo_Servicio_Externo, not on Recibo_Id. Only rows
                 ' whose Recibo_Servicio_Externo equals the receipt number are returned.
-                .Where(New TField("A", "Recibo_Servicio_Externo"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Numero))
+                .Where(New TField("A", "Recibo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(Me._Cols.Numero))
                 ' Only rows in state AP are returned, so payments in any other state are never
                 ' listed.
-                .Where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros.opIgual, New TValue("AP"))
+                .Where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
 
                 If .Open Then
                     If .RowCount > 0 Then

@@ -163,7 +163,7 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
         With Funcion
             ' Recibo_id is text, so it is cast to numeric before MAX. A text maximum would rank
             ' "9" above "12". Example: ids "7", "12" and "A3" give 12, so the next id is 13.
-            .Selected(New TMax(New TCast(New TField("A", "Recibo_id"), TypeField.Numeric), "Maximo"))
+            .Selected(New TMax(New TCast(New TField("A", "Recibo_id"), TypeField.Float), "Maximo"))
             .From(New TFrom("CxC_Recibo", "A", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sucursal))
@@ -285,12 +285,12 @@ Partial Public Class TCXCRecibo : Inherits WELVAVEX.AccesoTablas.TManagerTable
             End If
 
             Dim op As WELVAVEX.AccesoDatos.TExpOperation
-            op = New WELVAVEX.AccesoDatos.TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Sum, New TValue(monto))
+            op = New WELVAVEX.AccesoDatos.TExpOperation(New TField("Saldo_Acreedor"), OperacionExp.Suma, New TValue(monto))
             Dim _Case As TCase
             _Case = New TCase(Nothing, op)
             ' The new balance is chosen by a CASE that compares Saldo_Acreedor plus the amount
             ' with 0.5.
-            _Case.AddWhen(op, OperadoresFiltros.MayorO_Igual, New TValue(0.5), New TValue(0))
+            _Case.AddWhen(op, OperadoresFiltros.MayorOIgual, New TValue(0.5), New TValue(0))
 
             actualiza = New TUpdate(_Transaccion_FAS.Conexion)
             With actualiza

@@ -313,7 +313,7 @@ Partial Public Class TCXCRecibo
             ' so it reflects the balance after this payment.
             Dim setSaldo As TExpOperation = New TExpOperation(New TField("Saldo"), OperacionExp.Resta, New TValue(pMonto))
             Dim caseEstado As New TCase(Nothing, New TValue(0))
-            caseEstado.AddWhen(setSaldo, OperadoresFiltros.Cero, New TValue(0.5), New TValue(1))
+            caseEstado.AddWhen(setSaldo, OperadoresFiltros.Menor, New TValue(0.5), New TValue(1))
 
             Dim updTramite As New TUpdate(_Transaccion_FAS.Conexion)
             updTramite.Table = "cxc_tramites"

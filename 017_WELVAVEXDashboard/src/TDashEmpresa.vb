@@ -195,10 +195,10 @@ Public Class TDashEmpresa
                 QTemp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
                 ' TConjunto wraps the name for the LIKE comparison instead of TValue.
-                QTemp.Where(New TField("A", "Emp_Nombre"), OperadoresFiltros.[Like], New TConjunto(Param.Nombre))
+                QTemp.Where(New TField("A", "Emp_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
-            QTemp.OrdenBy("A", "Emp_Nombre", TipoOrden.Ascendent)
+            QTemp.OrdenBy("A", "Emp_Nombre", TipoOrden.Ascendente)
 
             If QTemp.Open Then
                 _Eof = If(QTemp.RowCount > 0, False, True)

@@ -217,12 +217,12 @@ Public Class TDashSegUsuario
                 .Where(New TField("B", "Menu_Id"), OperadoresFiltros.Igual, New TField("A", "Menu_Id"))
 
 
-                .OrdenBy("A", "Menu_Posicion", TipoOrden.ASC)
-                .OrdenBy("A", "Menu_Padre", TipoOrden.ASC)
+                .OrdenBy("A", "Menu_Posicion", TipoOrden.Ascendente)
+                .OrdenBy("A", "Menu_Padre", TipoOrden.Ascendente)
 
 
-                .OrdenBy("A", "Menu_Orden", TipoOrden.ASC)
-                .OrdenBy("A", "Menu_Id", TipoOrden.ASC)
+                .OrdenBy("A", "Menu_Orden", TipoOrden.Ascendente)
+                .OrdenBy("A", "Menu_Id", TipoOrden.Ascendente)
 
                 If .Open Then
                     _Data.Tables.Add(.Data)
@@ -387,10 +387,10 @@ Public Class TDashSegUsuario
             .Where(New TField("H", "Horario_id"), OperadoresFiltros.Igual, New TField("D", "Horario_id"))
             .Where(New TField("U", "usuario_id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
 
-            .Where(New TField("D", "Horario_dia"), OperadoresFiltros.Igual, New TDatePart(New TField("Getdate()"), PartOfDate.WeekDay, ""))
-            .Where(New TDatePart(New TField("D", "Horario_Hora_Entrada"), PartOfDate.Hour, ""), OperadoresFiltros.Igual, New TValue(Now.Hour))
-            .Where(New TField("H", "Horario_Fecha_Inicio"), OperadoresFiltros.Menor_Igual, New TValue(Now))
-            .Where(New TField("H", "Horario_Fecha_Final"), OperadoresFiltros.Mayor_Igual, New TValue(Now))
+            .Where(New TField("D", "Horario_dia"), OperadoresFiltros.Igual, New TDatePart(New TField("Getdate()"), PartOfDate.DW, ""))
+            .Where(New TDatePart(New TField("D", "Horario_Hora_Entrada"), PartOfDate.HH, ""), OperadoresFiltros.Igual, New TValue(Now.Hour))
+            .Where(New TField("H", "Horario_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            .Where(New TField("H", "Horario_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
             If .Open Then
                 If .Data.Rows.Count > 0 Then

@@ -92,7 +92,7 @@ Partial Public Class TDashboardData
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
                 ' The statistics window starts at midnight 91 days back, day-aligned like the
                 ' invoice and ticket queries.
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Fecha_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Now.Date.AddDays(-91)))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Fecha_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Now.Date.AddDays(-91)))
 
             End With
             ' This is today with the time of day removed. It is used only for the day bounds of
@@ -164,7 +164,7 @@ Partial Public Class TDashboardData
                 ' Today's invoices fall in the half-open range from today at midnight up to, but
                 ' not including, tomorrow. This covers every time of day. The yyyyMMdd string is a
                 ' date literal that SQL Server reads the same way under any language setting.
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
 
 
@@ -226,7 +226,7 @@ Partial Public Class TDashboardData
                 .Where(New WELVAVEX.AccesoDatos.TField("H", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
                 .Where(New WELVAVEX.AccesoDatos.TField("H", "Periodo"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
 
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorigual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Format(Hoy, "yyyyMMdd")))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New WELVAVEX.AccesoDatos.TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.diferente, New WELVAVEX.AccesoDatos.TValue(0))

@@ -126,7 +126,7 @@ Partial Public Class TDashboardData
             compra.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ''se hizoe sta modificacion para que solo jale los 3 mese anteriores
-            compra.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(Now.Date.AddDays(-91)))
+            compra.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Now.Date.AddDays(-91)))
 
             '#End Region
 
@@ -211,7 +211,7 @@ Partial Public Class TDashboardData
             ' tomorrow exclusive. Only today's invoices are summed, whatever their time of
             ' day. The yyyyMMdd text is read by SQL Server without regard to language
             ' settings.
-            venta.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(FechaPeriodoBD, "yyyyMMdd")))
+            venta.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(FechaPeriodoBD, "yyyyMMdd")))
             venta.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(FechaPeriodoBD.AddDays(1), "yyyyMMdd")))
 
             '#End Region
@@ -284,7 +284,7 @@ Partial Public Class TDashboardData
 
             ' This uses the same one-day window as invoices, so ticket totals also cover only
             ' today.
-            ventatick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(FechaPeriodoBD, "yyyyMMdd")))
+            ventatick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(FechaPeriodoBD, "yyyyMMdd")))
             ventatick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(FechaPeriodoBD.AddDays(1), "yyyyMMdd")))
 
             ventatick.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
@@ -372,7 +372,7 @@ Partial Public Class TDashboardData
             mermas.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ''se hizoe sta modificacion para que solo jale los 3 mese anteriores
-            mermas.Where(New TField("A", "Mov_Fecha_Aplicado"), OperadoresFiltros.MayorIgual, New TValue(Now.Date.AddDays(-91)))
+            mermas.Where(New TField("A", "Mov_Fecha_Aplicado"), OperadoresFiltros.MayorOIgual, New TValue(Now.Date.AddDays(-91)))
 
             '#End Region
 

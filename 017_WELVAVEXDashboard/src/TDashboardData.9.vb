@@ -62,8 +62,8 @@ Partial Public Class TDashboardData
             .Selected(New TField("A", "Lealtad_Venta_Cantidad"))
             .Selected(New TField("A", "Lealtad_Fecha_Generacion"))
             .From(New TFrom("DSB_Lealtad", "A", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(Emp))
-            .Where(New TField("A", "Lealtad_Periodo"), OperadoresFiltros.In, New TValue(pPeriodo))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(Emp))
+            .Where(New TField("A", "Lealtad_Periodo"), OperadoresFiltros.En, New TValue(pPeriodo))
             ' When Open fails the function returns False without setting _MsgError; only
             ' exceptions fill it.
             If .Open Then
@@ -131,7 +131,7 @@ Partial Public Class TDashboardData
             .Selected(New TField("A", "Emp_Id"))
             .Selected(New TField("A", "Suc_Id"))
             .From(New TFrom("DSB_Lealtad", "A", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(Emp))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(Emp))
             If .Open Then
                lista = (From A In .Data.Rows
                        Select New TRegLealtadDashboard With {
@@ -174,8 +174,8 @@ Partial Public Class TDashboardData
                .Selected(New TField("A", vCampo))
             Next
             .From(New TFrom("DSB_Excedente", "A", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(pEmp_Id))
-            .Where(New TField("A", "Excedente_Periodo"), OperadoresFiltros.In, New TValue(pPeriodo))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(pEmp_Id))
+            .Where(New TField("A", "Excedente_Periodo"), OperadoresFiltros.En, New TValue(pPeriodo))
             If .Open Then
                listaRetorno = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0)
                                Select New TRegExcedenteDashboard With {
@@ -222,7 +222,7 @@ Partial Public Class TDashboardData
             .Selected(New TField("A", "Emp_Id"))
             .Selected(New TField("A", "Suc_Id"))
             .From(New TFrom("DSB_Excedente", "A", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TValue(pEmp_Id))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TValue(pEmp_Id))
             If .Open AndAlso .Data.Rows.Count >= 1 Then
                Fec_Corte = (From A In .Data.Rows Where (listasuc.IndexOf(A("Suc_Id")) >= 0) Select CDate(A("Excedente_Fecha_Generacion"))).DefaultIfEmpty(Fec_Corte).Max
             End If

@@ -138,7 +138,7 @@ Partial Public Class TDashboardData
                 queryO.Selected(New TField("A", "General_Fec_Generacion"))
                 queryO.Selected(New TField("A", "Emp_Id"))
                 queryO.From(New TFrom("DSB_General", "A", True))
-                queryO.Where(New TField("A", "Emp_Id"), OperadoresFiltros.pLike, New TValue(pEmp_Id))
+                queryO.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Parecido, New TValue(pEmp_Id))
                 If queryO.Open Then
                     lstGeneral = (From A In queryO.Data.Rows _
                                Select New TRegGeneralDashboard With { _
@@ -201,8 +201,8 @@ Partial Public Class TDashboardData
             queryO2.Selected(New TField("A", "Venta_Impuesto"))
             queryO2.Selected(New TField("A", "Venta_Fecha_Generacion"))
             queryO2.From(New TFrom("DSB_Venta", "A", True))
-            queryO2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.pLike, New TValue(pEmp_Id))
-            queryO2.Where(New TField("A", "Venta_Periodo"), OperadoresFiltros.pLike, New TValue(pPeriodo))
+            queryO2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Parecido, New TValue(pEmp_Id))
+            queryO2.Where(New TField("A", "Venta_Periodo"), OperadoresFiltros.Parecido, New TValue(pPeriodo))
             If queryO2.Open Then
                 listVentas = (From A In queryO2.Data.Rows _
                              Select New TRegVentasDashboard With { _
@@ -269,7 +269,7 @@ Partial Public Class TDashboardData
                 query.Selected(New TField("A", "Emp_Id"))
                 query.Selected(New TField("A", "Suc_Id"))
                 query.From(New TFrom("DSB_Venta", "A", True))
-                query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.pLike, New TValue(pEmp_Id))
+                query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Parecido, New TValue(pEmp_Id))
                 If query.Open Then
                     lstVentas = (From A In query.Data.Rows Select New TRegVentasDashboard With {.Emp_Id = A("Emp_id"), .Suc_Id = A("Suc_Id"), .FechaGeneracion = A("Venta_Fecha_Generacion")}).ToList
                     If lstVentas.Count >= 1 Then

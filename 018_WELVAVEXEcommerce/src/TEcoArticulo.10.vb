@@ -18,7 +18,7 @@ Partial Public Class TEcoArticulo
                 Return Nothing
             End If
 
-            Dim tArticulos As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_X_Sucursal", "B")
+            Dim tArticulos As New TJoin(TTipoJoin.Inner, "Eco_Articulo_X_Sucursal", "B")
             tArticulos.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_Id"))
             tArticulos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
 
@@ -26,23 +26,23 @@ Partial Public Class TEcoArticulo
             tImagenes.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("C", "Emp_Id"))
             tImagenes.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("C", "Articulo_Id"))
 
-            Dim tDetalleAtributo As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo", "D")
+            Dim tDetalleAtributo As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "D")
             tDetalleAtributo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("D", "Emp_Id"))
             tDetalleAtributo.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("D", "Articulo_Id"))
 
-            Dim tDetalleValor As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo", "H")
+            Dim tDetalleValor As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "H")
             tDetalleValor.Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("H", "Emp_Id"))
             tDetalleValor.Where(New TField("A", "Articulo_Variable_Conjunto"), OperadoresFiltros.IGUAL, New TField("H", "Articulo_Id"))
             tDetalleValor.Where(New TField("H", "Representar_Imagen"), OperadoresFiltros.IGUAL, New TValue(1))
 
-            Dim tDetalleAtributoValor As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo_Detalle", "E")
+            Dim tDetalleAtributoValor As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo_Detalle", "E")
             tDetalleAtributoValor.Where(New TField("D", "Articulo_Atributo_Id"), OperadoresFiltros.IGUAL, New TField("E", "Articulo_Atributo_Id"))
 
-            Dim tAtributoDetalle As New TJoin(TTipoJoin.JOIN, "Eco_Atributo_Detalle", "F")
+            Dim tAtributoDetalle As New TJoin(TTipoJoin.Inner, "Eco_Atributo_Detalle", "F")
             tAtributoDetalle.Where(New TField("F", "Atributo_Detalle_Id"), OperadoresFiltros.IGUAL, New TField("E", "Atributo_Detalle_Id"))
             tAtributoDetalle.Where(New TField("D", "Atributo_Id"), OperadoresFiltros.IGUAL, New TField("F", "Atributo_Id"))
 
-            Dim tAtributo As New TJoin(TTipoJoin.JOIN, "Eco_Atributo", "G")
+            Dim tAtributo As New TJoin(TTipoJoin.Inner, "Eco_Atributo", "G")
             tAtributo.Where(New TField("D", "Atributo_Id"), OperadoresFiltros.IGUAL, New TField("G", "Atributo_Id"))
             tAtributo.Where(New TField("G", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("A", "Emp_Id"))
             tAtributo.Where(New TField("G", "Atributo_Id"), OperadoresFiltros.IGUAL, New TField("H", "Atributo_Id"))
@@ -71,7 +71,7 @@ Partial Public Class TEcoArticulo
             ' Leaves out the parent article itself, whose Articulo_Id equals its own
             ' Articulo_Variable_Conjunto.
             tImagenesT.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.DIFERENTE, New TField("A", "Articulo_Variable_Conjunto"))
-            tImagenesT.Where(New TField("C", "Imagen_Path"), OperadoresFiltros.DISTINTO, New TValue(""))
+            tImagenesT.Where(New TField("C", "Imagen_Path"), OperadoresFiltros.Diferente, New TValue(""))
 
 
             Dim tQueryArt As New TQuery(_Transaccion.Conexion)
@@ -125,10 +125,10 @@ Partial Public Class TEcoArticulo
                 End If
 
                 'ARMA LOS JOIN DE LA CONSULTA
-                Dim tDetalleValor As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo", "B")
+                Dim tDetalleValor As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "B")
                 tDetalleValor.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Atributo_Id"))
 
-                Dim tArticulos As New TJoin(TTipoJoin.JOIN, "Eco_Articulo", "C")
+                Dim tArticulos As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "C")
                 tArticulos.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
                 tArticulos.Where(New TField("C", "Articulo_Estado"), OperadoresFiltros.IGUAL, New TValue("A"))
                 tArticulos.Where(New TField("C", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_Id))
@@ -145,7 +145,7 @@ Partial Public Class TEcoArticulo
                 tQuery.From(tDetalleValor)
                 tQuery.From(tArticulos)
                 'WHERE
-                tQuery.Where(New TField("A", "Atributo_Detalle_Id"), OperadoresFiltros.DENTRO, New TConjunto(tStrAppend))
+                tQuery.Where(New TField("A", "Atributo_Detalle_Id"), OperadoresFiltros.En, New TConjunto(tStrAppend))
                 ' Restricts the match to variants of the current set.
                 tQuery.Where(New TField("C", "Articulo_Variable_Conjunto"), OperadoresFiltros.IGUAL, New TValue(_Cols.Articulo_Id))
 
@@ -181,30 +181,30 @@ Partial Public Class TEcoArticulo
                 ' lst_ars has at least one entry here, so the string always ends in a comma that
                 ' can be cut.
                 tStrArticulos = tStrArticulos.Substring(0, tStrArticulos.Length - 1)
-                qIdImg.Where(New TField("Articulo_Id"), OperadoresFiltros.DENTRO, New TConjunto(tStrArticulos))
+                qIdImg.Where(New TField("Articulo_Id"), OperadoresFiltros.En, New TConjunto(tStrArticulos))
 
                 'ARMA LOS JOIN DE LA CONSULTA
                 'tabla imagenes de articulo de variacion
-                Dim tDetalleValor As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo", "B")
+                Dim tDetalleValor As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "B")
                 tDetalleValor.Where(New TField("B", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Emp_Id))
                 tDetalleValor.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Id"))
 
-                Dim tDetalleAtributoValor As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo_Detalle", "C")
+                Dim tDetalleAtributoValor As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo_Detalle", "C")
                 tDetalleAtributoValor.Where(New TField("C", "Articulo_Atributo_Id"), OperadoresFiltros.IGUAL, New TField("B", "Articulo_Atributo_Id"))
 
-                Dim tAtributoDetalle As New TJoin(TTipoJoin.JOIN, "Eco_Atributo_Detalle", "D")
+                Dim tAtributoDetalle As New TJoin(TTipoJoin.Inner, "Eco_Atributo_Detalle", "D")
                 tAtributoDetalle.Where(New TField("D", "Atributo_Detalle_Id"), OperadoresFiltros.IGUAL, New TField("C", "Atributo_Detalle_Id"))
 
-                Dim tArticulos As New TJoin(TTipoJoin.JOIN, "Eco_Articulo", "E")
+                Dim tArticulos As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "E")
                 tArticulos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("E", "Articulo_Id"))
 
-                Dim tArticulosAtributo As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_Atributo", "F")
+                Dim tArticulosAtributo As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "F")
                 tArticulosAtributo.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("E", "Articulo_Variable_Conjunto"))
                 tArticulosAtributo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("E", "Emp_Id"))
                 tArticulosAtributo.Where(New TField("F", "Representar_Imagen"), OperadoresFiltros.IGUAL, New TValue(1))
 
                 'alias para Articulo_Atributo y Eco_Atributo para concatenar
-                Dim tAtributo As New TJoin(TTipoJoin.JOIN, "Eco_Atributo", "G")
+                Dim tAtributo As New TJoin(TTipoJoin.Inner, "Eco_Atributo", "G")
                 tAtributo.Where(New TField("D", "Atributo_Id"), OperadoresFiltros.IGUAL, New TField("G", "Atributo_Id"))
                 tAtributo.Where(New TField("G", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("B", "Emp_Id"))
                 tAtributo.Where(New TField("G", "Atributo_Id"), OperadoresFiltros.IGUAL, New TField("F", "Atributo_Id"))

@@ -8,7 +8,7 @@ Partial Public Class TEcoArticulo
     Function Consultar_Articulos_Vistos_Por_Socio(ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pSocio_Id As Long) As List(Of TRegEcoArticulo)
         Try
             Dim ListNew As New List(Of TRegEcoArticulo)
-            Dim joinEcoArt As New TJoin(TTipoJoin.JOIN, "Eco_Articulo", "B", True)
+            Dim joinEcoArt As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "B", True)
 
             With joinEcoArt
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -17,7 +17,7 @@ Partial Public Class TEcoArticulo
 
             ' LEFT JOIN keeps products with no image; their Imagen_Path is NULL and becomes an
             ' empty string when mapped.
-            Dim joinEcoArtImgs As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_Imagenes", "C", True)
+            Dim joinEcoArtImgs As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "C", True)
 
             With joinEcoArtImgs
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -25,7 +25,7 @@ Partial Public Class TEcoArticulo
             End With
 
             ' Inner join: a product with no entry for this branch is dropped from the list.
-            Dim joinEcoArtXSuc As New TJoin(TTipoJoin.JOIN, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim joinEcoArtXSuc As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
 
             With joinEcoArtXSuc
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -33,7 +33,7 @@ Partial Public Class TEcoArticulo
                 .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
-            Dim joinEcoCategoria_Articulo As New TJoin(TTipoJoin.JOIN, "Eco_Categoria_Articulo", "E", True)
+            Dim joinEcoCategoria_Articulo As New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "E", True)
 
             With joinEcoCategoria_Articulo
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -102,7 +102,7 @@ Partial Public Class TEcoArticulo
                 .Where(New TField("ImagenPrincipal"), OperadoresFiltros.Igual, New TValue(1))
 
                 ' Most recently viewed products come first.
-                .OrdenBy(New TField("tmp", "Historial_Fec_Actualizacion"), TipoOrden.Desc)
+                .OrdenBy(New TField("tmp", "Historial_Fec_Actualizacion"), TipoOrden.Descendente)
 
             End With
 

@@ -16,27 +16,27 @@ Partial Public Class TEcoArticulo
             ' Left join, so a product with no images still returns one row with a null
             ' Imagen_Path. The other joins are inner, so a product missing its brand, house,
             ' category, department or branch link returns no row.
-            Dim jImag As New TJoin(TTipoJoin.LeftOuterJoin, "Eco_Articulo_Imagenes", "B")
+            Dim jImag As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B")
             jImag.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             jImag.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim jCasa As New TJoin(TTipoJoin.InnerJoin, "Eco_Casa", "C")
+            Dim jCasa As New TJoin(TTipoJoin.Inner, "Eco_Casa", "C")
             jCasa.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             jCasa.Where(New TField("A", "Casa_Id"), OperadoresFiltros.Igual, New TField("C", "Casa_Id"))
 
-            Dim jCat As New TJoin(TTipoJoin.InnerJoin, "Eco_Categoria_Articulo", "D")
+            Dim jCat As New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "D")
             jCat.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             jCat.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))
 
-            Dim jDpto As New TJoin(TTipoJoin.InnerJoin, "Eco_Departamento", "E")
+            Dim jDpto As New TJoin(TTipoJoin.Inner, "Eco_Departamento", "E")
             jDpto.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             jDpto.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("E", "Depto_Id"))
 
-            Dim jMarca As New TJoin(TTipoJoin.InnerJoin, "Eco_Marca", "F")
+            Dim jMarca As New TJoin(TTipoJoin.Inner, "Eco_Marca", "F")
             jMarca.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             jMarca.Where(New TField("A", "Marca_Id"), OperadoresFiltros.Igual, New TField("F", "Marca_Id"))
 
-            Dim jArt2Suc As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "G")
+            Dim jArt2Suc As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "G")
             jArt2Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             jArt2Suc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("G", "Articulo_Id"))
 
@@ -71,7 +71,7 @@ Partial Public Class TEcoArticulo
             ' There is one row per image, and the row with the highest Imagen_Principal comes
             ' first. Scalar fields are read from row 0 and Imagenes keeps this order, so the main
             ' image is Imagenes(0).
-            q.OrdenBy(New TField("B", "Imagen_Principal"), TipoOrden.Desc)
+            q.OrdenBy(New TField("B", "Imagen_Principal"), TipoOrden.Descendente)
 
             If q.Open = True Then
                 If q.RowCount > 0 Then
@@ -133,15 +133,15 @@ Partial Public Class TEcoArticulo
         Try
             Dim rReg As New List(Of TRegEcoArticulo)
 
-            Dim jImag As New TJoin(TTipoJoin.LeftOuterJoin, "Eco_Articulo_Imagenes", "B")
+            Dim jImag As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B")
             jImag.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             jImag.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim jCat As New TJoin(TTipoJoin.LeftOuterJoin, "Eco_Categoria_Articulo", "C")
+            Dim jCat As New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C")
             jCat.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             jCat.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim jArt2Suc As New TJoin(TTipoJoin.LeftOuterJoin, "Eco_Articulo_x_Sucursal", "D")
+            Dim jArt2Suc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D")
             jArt2Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             jArt2Suc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
@@ -207,7 +207,7 @@ Partial Public Class TEcoArticulo
                 ' id = 1 keeps exactly one row per product, the one with its main image.
                 .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                 ' Results are sorted by descending Score, with ties broken by name.
-                .OrdenBy(New TField("tmp", "Score"), TipoOrden.Desc)
+                .OrdenBy(New TField("tmp", "Score"), TipoOrden.Descendente)
                 .OrdenBy(New TField("tmp", "Articulo_Nombre"))
             End With
 

@@ -12,15 +12,15 @@ Partial Public Class TEcoArticulo
         Try
             Dim Lista As New List(Of TRegEcoArticulo)
             'query interno
-            Dim JoinA As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_Imagenes", "B", True)
+            Dim JoinA As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B", True)
             JoinA.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             JoinA.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim JoinC As New TJoin(TTipoJoin.InnerJoin, "Eco_Categoria_Articulo", "C", True)
+            Dim JoinC As New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "C", True)
             JoinC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JoinC.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim JoinD As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim JoinD As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
             JoinD.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             JoinD.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
@@ -79,7 +79,7 @@ Partial Public Class TEcoArticulo
                 .Selected(New TField("tmp", "Imagen_Path"))
                 .From(New TFrom(SqlA, "tmp"))
                 .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
-                .OrdenBy(New TField("tmp", "Articulo_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("tmp", "Articulo_Nombre"), TipoOrden.Ascendente)
             End With
 
             If sqlFinal.Open Then

@@ -32,21 +32,21 @@ Partial Public Class TEcoArticulo
             Dim lista As New List(Of WELVAVEX.AccesoTablas.TRegEcoArticulo)
 
             'articulo - imagen
-            Dim vjoin1 As New TJoin(TTipoJoin.Inner_Join, "Eco_Articulo_Imagenes", "B", True)
+            Dim vjoin1 As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "B", True)
             vjoin1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             vjoin1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             '-------------------------------------------------------------------------------------------
-            Dim vjoin12 As New TJoin(TTipoJoin.Left_Join, "Eco_Categoria_Articulo", "C", True)
+            Dim vjoin12 As New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C", True)
             vjoin12.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             vjoin12.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim vjoin13 As New TJoin(TTipoJoin.Left_Join, "Eco_SubCategoria_Articulo", "S", True)
+            Dim vjoin13 As New TJoin(TTipoJoin.Left, "Eco_SubCategoria_Articulo", "S", True)
             vjoin13.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             vjoin13.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("S", "Categoria_Id"))
             vjoin13.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
 
-            Dim vJoin14 As New TJoin(TTipoJoin.Left_Join, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim vJoin14 As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D", True)
             vJoin14.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             vJoin14.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
@@ -83,7 +83,7 @@ Partial Public Class TEcoArticulo
             qry2.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
 
             If Not String.IsNullOrEmpty(strSubcategorias) Then
-                qry2.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.[In], New TConjunto(strSubcategorias))
+                qry2.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.En, New TConjunto(strSubcategorias))
             End If
 
             qry2.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))

@@ -40,31 +40,31 @@ Partial Public Class TEcoArticulo
             End If
             _Lst = New List(Of WELVAVEX.AccesoTablas.TRegEcoArticulo)
 
-            _Join_Imagenes = New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_Imagenes", "B", True)
-            _Join_Imagenes.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            _Join_Imagenes.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
+            _Join_Imagenes = New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B", True)
+            _Join_Imagenes.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Join_Imagenes.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             ' Inner joins with department, category and subcategory drop any article missing one
             ' of them.
-            _Join_Departamento = New TJoin(TTipoJoin.InnerJoin, "Eco_Departamento", "DE", True)
-            _Join_Departamento.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("DE", "Emp_Id"))
-            _Join_Departamento.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("DE", "Depto_Id"))
+            _Join_Departamento = New TJoin(TTipoJoin.Inner, "Eco_Departamento", "DE", True)
+            _Join_Departamento.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("DE", "Emp_Id"))
+            _Join_Departamento.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("DE", "Depto_Id"))
 
-            _Join_Categoria = New TJoin(TTipoJoin.InnerJoin, "Eco_Categoria_Articulo", "C", True)
-            _Join_Categoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-            _Join_Categoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("C", "Categoria_Id"))
+            _Join_Categoria = New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "C", True)
+            _Join_Categoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            _Join_Categoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
 
-            _Join_Subcategoria = New TJoin(TTipoJoin.InnerJoin, "Eco_SubCategoria_Articulo", "S", True)
-            _Join_Subcategoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "Emp_Id"))
-            _Join_Subcategoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "Categoria_Id"))
-            _Join_Subcategoria.Where(New TField("A", "SubCategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("S", "SubCategoria_Id"))
+            _Join_Subcategoria = New TJoin(TTipoJoin.Inner, "Eco_SubCategoria_Articulo", "S", True)
+            _Join_Subcategoria.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            _Join_Subcategoria.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("S", "Categoria_Id"))
+            _Join_Subcategoria.Where(New TField("A", "SubCategoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
 
             ' Inner join, so articles with no row for the branch are left out. The branch filter
             ' and the branch price both come from this table.
-            Dim _JoinEsPadre As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "D", True)
-            _JoinEsPadre.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-            _JoinEsPadre.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField("D", "Articulo_Id"))
+            Dim _JoinEsPadre As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
+            _JoinEsPadre.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            _JoinEsPadre.Where(New TField("A", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
             Dim _CaseEsPadre As TCase
             _CaseEsPadre = New TCase(New TField(""), New TValue(0), "EsPadre")
@@ -96,21 +96,21 @@ Partial Public Class TEcoArticulo
             _QTmp.From(_Join_Subcategoria) 'Join para obtener la subcategoria del articulo
             _QTmp.From(_JoinEsPadre) ' Join con los datos del articulo por sucursal
 
-            _QTmp.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id)) 'Filtro de empresa
-            _QTmp.Where(New TField("D", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TField(CStr(pSuc_Id)))
-            _QTmp.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Departamento_Id))
+            _QTmp.Where(New TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id)) 'Filtro de empresa
+            _QTmp.Where(New TField("D", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField(CStr(pSuc_Id)))
+            _QTmp.Where(New TField("A", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Departamento_Id))
             ' A Categoria_Id of zero or less means every category in the department.
-            If _Cols.Categoria_Id > 0 Then _QTmp.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue(_Cols.Categoria_Id))
-            If Not String.IsNullOrEmpty(_Sql) Then _QTmp.Where(New TField("CONCAT(A.Categoria_Id, '_', A.SubCategoria_Id)"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIn, New TConjunto(_Sql))
-            _QTmp.Where(New TField("A", "Articulo_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("A"))
-            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("CB"))
-            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New TValue("BU"))
+            If _Cols.Categoria_Id > 0 Then _QTmp.Where(New TField("A", "Categoria_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Categoria_Id))
+            If Not String.IsNullOrEmpty(_Sql) Then _QTmp.Where(New TField("CONCAT(A.Categoria_Id, '_', A.SubCategoria_Id)"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New TConjunto(_Sql))
+            _QTmp.Where(New TField("A", "Articulo_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue("A"))
+            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue("CB"))
+            _QTmp.WhereOR(New TField("Articulo_Visibilidad"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue("BU"))
             ' Only articles enabled for sale in this branch.
-            _QTmp.Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros.opIgual, New TValue(1))
+            _QTmp.Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim _Where_ArtOcultoSinExistencia As New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.opIgual, New TValue(1), Nothing)
-            Dim _Where_ArtExistencia As New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros.opIgual, New TValue(1), Nothing)
-            Dim _Where_ArtOculto As New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.opIgual, New TValue(0), Nothing)
+            Dim _Where_ArtOcultoSinExistencia As New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing)
+            Dim _Where_ArtExistencia As New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing)
+            Dim _Where_ArtOculto As New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(0), Nothing)
             _QTmp.WhereOR(_Where_ArtOcultoSinExistencia, _Where_ArtExistencia, True)
             _QTmp.WhereOR(_Where_ArtOculto, Nothing, False)
 
@@ -131,7 +131,7 @@ Partial Public Class TEcoArticulo
                 .From(New TFrom(_QTmp, "tmp"))
                 ' Keeps only the first-numbered row per article. Without this, an article with
                 ' three images would be listed three times.
-                .Where(New TField("id"), OperadoresFiltros.opIgual, New TValue(1))
+                .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                 .OrdenBy(New TField("tmp", "Articulo_Nombre"), TipoOrden.Ascendente)
             End With
 

@@ -24,13 +24,13 @@ Partial Public Class TEcoArticulo
                     Next
                     ListaCategoriaId = ListaCategoriaId.Substring(0, ListaCategoriaId.Length - 1)
                 End If
-                Dim JImagenes As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_Imagenes", "B", True)
+                Dim JImagenes As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B", True)
                 JImagenes.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 JImagenes.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
-                Dim jcategorias As New TJoin(TTipoJoin.InnerJoin, "Eco_Categoria_Articulo", "C", True)
+                Dim jcategorias As New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "C", True)
                 jcategorias.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 jcategorias.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
-                Dim jsuc As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "D", True)
+                Dim jsuc As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
                 jsuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 jsuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
                 Dim esPadre As New TCase(New TField(""), New TValue(0), "EsPadre")
@@ -59,11 +59,11 @@ Partial Public Class TEcoArticulo
                 NestedQuery.CrossApply(New TCrossApply("SELECT dbo.FuzzyMatchString('" & Replace(_Cols.Nombre, "'", "''") & "', A.Articulo_Nombre) AS Score", "CA"))
                 NestedQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 NestedQuery.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField(CStr(pSuc_Id)))
-                NestedQuery.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Contiene_en, New TConjunto(ListaCategoriaId))
+                NestedQuery.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(ListaCategoriaId))
                 ' The fuzzy score must reach 70% of the search name's length. Convert.ToInt32
                 ' rounds half to even: a length of 10 needs 7, a length of 5 (3.5) needs 4, and a
                 ' length of 3 (2.1) needs 2.
-                NestedQuery.Where(New TField("CA", "Score"), OperadoresFiltros.Mayor_o_igual_que, New TValue(Convert.ToInt32(_Cols.Nombre.Length * 0.7)))
+                NestedQuery.Where(New TField("CA", "Score"), OperadoresFiltros.MayorOIgual, New TValue(Convert.ToInt32(_Cols.Nombre.Length * 0.7)))
                 NestedQuery.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
                 NestedQuery.WhereOR(New TField("Articulo_Visibilidad"), OperadoresFiltros.Igual, New TValue("CB"))
                 NestedQuery.WhereOR(New TField("Articulo_Visibilidad"), OperadoresFiltros.Igual, New TValue("BU"))
@@ -95,7 +95,7 @@ Partial Public Class TEcoArticulo
                     .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                     ' The outer query works on the numbered rows, so the image filter on id and
                     ' the name ordering apply after the ranking.
-                    .OrdenBy(New TField("tmp", "Articulo_Nombre"), TipoOrden.Asc)
+                    .OrdenBy(New TField("tmp", "Articulo_Nombre"), TipoOrden.Ascendente)
                 End With
                 If Q.Open Then
                     If Q.RowCount > 0 Then
@@ -151,16 +151,16 @@ Partial Public Class TEcoArticulo
     ''' </summary>
     Public Function Consultar_Articulo_Variaciones() As List(Of TRegVariacionArticulo)
         Try
-            Dim JAtributoDetalle As New TJoin(TTipoJoin.InnerJoin, "Eco_Atributo_Detalle", "B", True)
+            Dim JAtributoDetalle As New TJoin(TTipoJoin.Inner, "Eco_Atributo_Detalle", "B", True)
             JAtributoDetalle.Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Id"))
             ' The company filter sits in an inner join condition, so it drops rows just as a WHERE
             ' clause would.
             JAtributoDetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            Dim JArticuloAtributo As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_Atributo", "C", True)
+            Dim JArticuloAtributo As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo", "C", True)
             JArticuloAtributo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JArticuloAtributo.Where(New TField("B", "Atributo_Id"), OperadoresFiltros.Igual, New TField("C", "Atributo_Id"))
             JArticuloAtributo.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
-            Dim JArticuloAtributoDetalle As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_Atributo_Detalle", "D", True)
+            Dim JArticuloAtributoDetalle As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Atributo_Detalle", "D", True)
             JArticuloAtributoDetalle.Where(New TField("D", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Atributo_Id"))
             JArticuloAtributoDetalle.Where(New TField("D", "Atributo_Detalle_Id"), OperadoresFiltros.Igual, New TField("B", "Atributo_Detalle_Id"))
             Dim tsql As New TQuery(_Transaccion.Conexion)
@@ -175,9 +175,9 @@ Partial Public Class TEcoArticulo
             tsql.From(JAtributoDetalle)
             tsql.From(JArticuloAtributo)
             tsql.From(JArticuloAtributoDetalle)
-            tsql.OrdenBy(New TField("A", "Atributo_Id"), TipoOrden.Asc)
+            tsql.OrdenBy(New TField("A", "Atributo_Id"), TipoOrden.Ascendente)
             ' Base descending puts each attribute's base detail ahead of its other details.
-            tsql.OrdenBy(New TField("D", "Base"), TipoOrden.Desc)
+            tsql.OrdenBy(New TField("D", "Base"), TipoOrden.Descendente)
             If tsql.Open Then
                 If tsql.RowCount > 0 Then
                     Dim TItems As New List(Of TRegVariacionArticulo)
@@ -210,7 +210,7 @@ Partial Public Class TEcoArticulo
     ''' </summary>
     Public Function ListaArticuloxSucursal(pEmp_Id As Integer, pSuc_Id As Integer) As List(Of TRegEcoArticulo)
         Try
-            Dim JAxS As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "B", True)
+            Dim JAxS As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "B", True)
             JAxS.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             JAxS.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             Dim Q As New TQuery(_Transaccion.Conexion)

@@ -119,16 +119,16 @@ Partial Public Class TEcoArticulo
             Dim pLista_retorno As New List(Of TRegEcoArticulo)
 
             ' Inner join, so items without any image row are left out.
-            Dim objJoinItemImg As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_Imagenes", "B", True)
+            Dim objJoinItemImg As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "B", True)
             objJoinItemImg.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             objJoinItemImg.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
 
-            Dim objJoinCategoriaItem As New TJoin(TTipoJoin.LeftJoin, "Eco_Categoria_Articulo", "C", True)
+            Dim objJoinCategoriaItem As New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C", True)
             objJoinCategoriaItem.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             objJoinCategoriaItem.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim objJoinItemxSuc As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim objJoinItemxSuc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D", True)
             objJoinItemxSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             objJoinItemxSuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
@@ -162,7 +162,7 @@ Partial Public Class TEcoArticulo
                 'para que muestre solo los articulos que tienen como Nuevo = 1 
                 .Where(New TField("A", "Articulo_Nuevo_Eco"), OperadoresFiltros.Igual, New TValue(1))
                 ' An item stays "new" up to and including the moment of its end date.
-                .Where(New TField("A", "Articulo_Nuevo_Eco_FecFinal"), OperadoresFiltros.MayorIgual, New TField("GETDATE()"))
+                .Where(New TField("A", "Articulo_Nuevo_Eco_FecFinal"), OperadoresFiltros.MayorOIgual, New TField("GETDATE()"))
 
                 .Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 

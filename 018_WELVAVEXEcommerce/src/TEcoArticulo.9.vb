@@ -19,9 +19,9 @@ Partial Public Class TEcoArticulo
             vQry = New TQuery(Me._Transaccion.Conexion)
             vQry.Selected(New TField("Eco_Parametro_Valor"))
             vQry.From(New TFrom("Eco_Parametro", True))
-            vQry.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Emp_Id))
-            vQry.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_Id))
-            vQry.Where(New TField("Eco_Parametro_Nombre"), OperadoresFiltros._Igual, New TValue("CantidadArticulosTopVentas"))
+            vQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            vQry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            vQry.Where(New TField("Eco_Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("CantidadArticulosTopVentas"))
 
             vCant = 0
 
@@ -44,19 +44,19 @@ Partial Public Class TEcoArticulo
             vArticulos = New List(Of TRegEcoArticulo)
 
             Dim vJoinImagenes As TJoin
-            vJoinImagenes = New TJoin(TTipoJoin._Left_Join, "Eco_Articulo_Imagenes", "B", True)
-            vJoinImagenes.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            vJoinImagenes.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+            vJoinImagenes = New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "B", True)
+            vJoinImagenes.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            vJoinImagenes.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim vJoinAxS As TJoin
-            vJoinAxS = New TJoin(TTipoJoin._Right_Join, "Eco_Articulo_x_Sucursal", "D", True)
-            vJoinAxS.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            vJoinAxS.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("D", "Articulo_Id"))
+            vJoinAxS = New TJoin(TTipoJoin.Right, "Eco_Articulo_x_Sucursal", "D", True)
+            vJoinAxS.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            vJoinAxS.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
             Dim vJoinCatArticulo As TJoin
-            vJoinCatArticulo = New TJoin(TTipoJoin._Right_Join, "Eco_Categoria_Articulo", "C", True)
-            vJoinCatArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            vJoinCatArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("C", "Categoria_Id"))
+            vJoinCatArticulo = New TJoin(TTipoJoin.Right, "Eco_Categoria_Articulo", "C", True)
+            vJoinCatArticulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            vJoinCatArticulo.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
             'Sub query previo
             Dim vSQrySub As New TQuery(Me._Transaccion.Conexion)
@@ -79,33 +79,33 @@ Partial Public Class TEcoArticulo
             vSQrySub.From(vJoinCatArticulo)
             vSQrySub.From(vJoinAxS)
 
-            vSQrySub.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Emp_Id))
-            vSQrySub.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField(pSuc_Id))
-            vSQrySub.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros._Igual, New TValue("A"))
-            vSQrySub.Where(New TField("A", "Articulo_TopVentas_Mostrar"), OperadoresFiltros._Igual, New TValue(1))
-            vSQrySub.Where(New TField("D", "AxS_Top_Venta"), OperadoresFiltros._Mayor, New TValue(0))
-            vSQrySub.Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros._Igual, New TValue(1))
+            vSQrySub.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            vSQrySub.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField(pSuc_Id))
+            vSQrySub.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+            vSQrySub.Where(New TField("A", "Articulo_TopVentas_Mostrar"), OperadoresFiltros.Igual, New TValue(1))
+            vSQrySub.Where(New TField("D", "AxS_Top_Venta"), OperadoresFiltros.Mayor, New TValue(0))
+            vSQrySub.Where(New TField("D", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
             'Departamento
             If pDepartamentoId > 0 Then
-                vSQrySub.Where(New TField("A", "Depto_Id"), OperadoresFiltros._Igual, New TField(pDepartamentoId))
+                vSQrySub.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField(pDepartamentoId))
             End If
             'Categoria
             If pCategoriaId > 0 Then
-                vSQrySub.Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField(pCategoriaId))
+                vSQrySub.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField(pCategoriaId))
             End If
             'Subcategoria
             If pSubcategoriaId > 0 Then
-                vSQrySub.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField(pSubcategoriaId))
+                vSQrySub.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField(pSubcategoriaId))
             End If
 
             'Se validan los articuos que se muestran en la tienda
             Dim vWhere As TWhere
             Dim vWhere2 As TWhere
             Dim vWhere3 As TWhere
-            vWhere = New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros._Igual, New TValue(1), Nothing)
-            vWhere2 = New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros._Igual, New TValue(1), Nothing)
-            vWhere3 = New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros._Igual, New TValue(0), Nothing)
+            vWhere = New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing)
+            vWhere2 = New TWhere(New TField("A", "Articulo_Existencia_Eco"), OperadoresFiltros.Igual, New TValue(1), Nothing)
+            vWhere3 = New TWhere(New TField("A", "Articulo_OcultoSinExistencia_Eco"), OperadoresFiltros.Igual, New TValue(0), Nothing)
 
             ' These two calls combine the hide-without-stock flag with the stock flag.
             ' Together they decide which articles the store shows.
@@ -133,10 +133,10 @@ Partial Public Class TEcoArticulo
                 ' Keeps only the first-ranked image row of each article. Without this filter
                 ' an article would appear once per image and use up several places of the top
                 ' count.
-                .Where(New TField("id"), OperadoresFiltros._Igual, New TValue(1))
+                .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                 ' Ascending order, so the lowest positive AxS_Top_Venta ranks first. A zero is
                 ' already excluded by the subquery, so zero never means first place.
-                .OrdenBy(New TField("tmp", "AxS_Top_Venta"), TipoOrden._Ascendente)
+                .OrdenBy(New TField("tmp", "AxS_Top_Venta"), TipoOrden.Ascendente)
             End With
 
             Dim vArticulo As TRegEcoArticulo
@@ -216,13 +216,13 @@ Partial Public Class TEcoArticulo
 
 
                 Dim vJoinArtAttr As TJoin
-                vJoinArtAttr = New TJoin(TTipoJoin._Right_Join, "Eco_Articulo_Atributo", "B", True)
-                vJoinArtAttr.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Atributo_Id"))
+                vJoinArtAttr = New TJoin(TTipoJoin.Right, "Eco_Articulo_Atributo", "B", True)
+                vJoinArtAttr.Where(New TField("A", "Articulo_Atributo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Atributo_Id"))
 
                 Dim vJoinArt As TJoin
-                vJoinArt = New TJoin(TTipoJoin._Right_Join, "Eco_Articulo", "C", True)
-                vJoinArt.Where(New TField("C", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
-                vJoinArt.Where(New TField("C", "Articulo_Estado"), OperadoresFiltros._Igual, New TValue("A"))
+                vJoinArt = New TJoin(TTipoJoin.Right, "Eco_Articulo", "C", True)
+                vJoinArt.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
+                vJoinArt.Where(New TField("C", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
 
                 Dim vQry As TQuery
                 vQry = New TQuery(Me._Transaccion.Conexion)
@@ -232,12 +232,12 @@ Partial Public Class TEcoArticulo
                 vQry.From(vJoinArtAttr)
                 vQry.From(vJoinArt)
 
-                vQry.Where(New TField("A", "Atributo_Detalle_Id"), OperadoresFiltros._In, New TConjunto(vStrArtAttrDets))
+                vQry.Where(New TField("A", "Atributo_Detalle_Id"), OperadoresFiltros.En, New TConjunto(vStrArtAttrDets))
                 ' Candidates are the members of the given article's variation set, leaving out
                 ' the parent itself. The parent's Articulo_Variable_Conjunto equals its own
                 ' Articulo_Id.
-                vQry.Where(New TField("C", "Articulo_Variable_Conjunto"), OperadoresFiltros._Diferente, New TField("C", "Articulo_Id"))
-                vQry.Where(New TField("C", "Articulo_Variable_Conjunto"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+                vQry.Where(New TField("C", "Articulo_Variable_Conjunto"), OperadoresFiltros.Diferente, New TField("C", "Articulo_Id"))
+                vQry.Where(New TField("C", "Articulo_Variable_Conjunto"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
                 ' An article qualifies only if it matched every chosen value. With ids 4,7,9 a
                 ' variation needs a count of 3. Duplicate ids in the array raise the required
@@ -272,8 +272,8 @@ Partial Public Class TEcoArticulo
     Public Function Consultar_Articulo_Es_Padre(ByVal pSuc_Id As Integer) As Integer
         Try
             Dim vJoinAxS As TJoin
-            vJoinAxS = New TJoin(TTipoJoin._Right_Join, "Eco_Articulo_x_Sucursal", "B", True)
-            vJoinAxS.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+            vJoinAxS = New TJoin(TTipoJoin.Right, "Eco_Articulo_x_Sucursal", "B", True)
+            vJoinAxS.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim vQry As TQuery
             vQry = New TQuery(Me._Transaccion.Conexion)
@@ -287,9 +287,9 @@ Partial Public Class TEcoArticulo
             vQry.From(New TFrom("Eco_Articulo", "A", True))
             vQry.From(vJoinAxS)
 
-            vQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Emp_Id))
-            vQry.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_Id))
-            vQry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(Me._Cols.Articulo_Id))
+            vQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            vQry.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            vQry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Articulo_Id))
 
             If vQry.Open Then
                 If vQry.RowCount > 0 Then

@@ -288,7 +288,7 @@ Partial Public Class TEcoArticulo
             ' Any other filter type leaves only the company condition, so every product of the
             ' company is returned.
             If Param.TipoFiltro = TParam.Nombre Then
-                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                sql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 ' For a code search the code is read from Param.Nombre and matched exactly against
                 ' Articulo_Id.
@@ -366,7 +366,7 @@ Partial Public Class TEcoArticulo
             ' The inner join returns the product only if it is linked to the requested branch. For
             ' example, a product linked to branches 2 and 3, loaded with pSuc_Id 4, gives no rows
             ' and sets _Eof.
-            Dim join As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "B", True)
+            Dim join As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "B", True)
             join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             join.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 

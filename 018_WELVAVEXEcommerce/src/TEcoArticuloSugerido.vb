@@ -55,9 +55,9 @@ Public Class TEcoArticuloSugerido
             Comm.SetValue("Articulo_Id", New TValue(_Cols.Articulo_Id))
             Comm.SetValue("Emp_Id", New TValue(_Cols.Emp_Id))
             Comm.SetValue("Articulo_Fec_Actualizacion", New TValue(Now))
-            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
-            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
+            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Comm.Execute() Then
                 Return True
             Else
@@ -77,9 +77,9 @@ Public Class TEcoArticuloSugerido
 
             Dim Comm As New TDelete(_Transaccion.Conexion)
             Comm.Table = "Eco_Articulo_Sugerido"
-            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
-            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
+            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Comm.Execute() Then
                 Return True
             Else
@@ -104,13 +104,13 @@ Public Class TEcoArticuloSugerido
             Com.Selected(New TField("B", "Articulo_Nombre"))
             Com.From(New TFrom("Eco_Articulo_Sugerido", "A", True))
             Com.From(New TFrom("Eco_Articulo", "B", True))
-            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            Com.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
-            Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Com.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
+            Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             ' Joins Eco_Articulo on the substitute id, so Articulo_Nombre is the substitute's
             ' name.
-            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
-            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
+            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
             If Com.Open() Then
                 If Com.RowCount > 0 Then
@@ -160,8 +160,8 @@ Public Class TEcoArticuloSugerido
 
             Dim Comm As New TDelete(_Transaccion.Conexion)
             Comm.Table = "Eco_Articulo_Sugerido"
-            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(pEmp_Id))
-            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.TIgual, New TValue(pArticulo_Id))
+            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             If Comm.Execute() Then
                 Return True
             Else
@@ -185,9 +185,9 @@ Public Class TEcoArticuloSugerido
 
             Dim Comm As New TDelete(Me._Transaccion.Conexion)
             Comm.Table = "Eco_Articulo_Sugerido"
-            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Sustituto_Id))
-            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            Comm.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Comm.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
+            Comm.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If Comm.Execute() Then
                 Return True
             Else
@@ -218,11 +218,11 @@ Public Class TEcoArticuloSugerido
             Com.From(New TFrom("Eco_Articulo_Sugerido", "A", True))
             Com.From(New TFrom("Eco_Articulo", "B", True))
 
-            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(pEmp_Id))
-            Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TValue(pArticuloId))
+            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Com.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticuloId))
             ' The name returned is the substitute's name, joined on Sustituto_Id.
-            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
-            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
+            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
             ' A failed Open returns Nothing. A query with no rows returns an empty list.
             If Com.Open Then
@@ -254,9 +254,9 @@ Public Class TEcoArticuloSugerido
 
             ' Inner join, so a substitute with no row in Eco_Articulo_Imagenes is left out of the
             ' result entirely.
-            Dim TJImg As New TJoin(TTipoJoin.TInnerJoin, "Eco_Articulo_Imagenes", "D", True)
-            TJImg.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("D", "Articulo_Id"))
-            TJImg.Where(New TField("F", "Emp_Id"), OperadoresFiltros.TIgual, New TField("D", "Emp_Id"))
+            Dim TJImg As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "D", True)
+            TJImg.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
+            TJImg.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
 
 
             Dim sel As New TQuery(Me._Transaccion.Conexion)
@@ -280,30 +280,30 @@ Public Class TEcoArticuloSugerido
             sel.From(New TFrom("Eco_Articulo", "F", True))
             sel.From(TJImg)
 
-            sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TField("B", "Emp_Id"))
-            sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("B", "Articulo_Id"))
-            sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("F", "Emp_Id"))
-            sel.Where(New TField("B", "Sustituto_Id"), OperadoresFiltros.TIgual, New TField("F", "Articulo_Id"))
-            sel.Where(New TField("F", "Emp_Id"), OperadoresFiltros.TIgual, New TField("E", "Emp_Id"))
-            sel.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("E", "Articulo_Id"))
-            sel.Where(New TField("F", "Emp_Id"), OperadoresFiltros.TIgual, New TField("C", "Emp_Id"))
-            sel.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.TIgual, New TField("C", "Categoria_Id"))
+            sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
+            sel.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            sel.Where(New TField("B", "Sustituto_Id"), OperadoresFiltros.Igual, New TField("F", "Articulo_Id"))
+            sel.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            sel.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
+            sel.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            sel.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
 
             ' The company and base product come from Col, so set Col before calling. Only the
             ' branch is passed in.
-            sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
-            sel.Where(New TField("E", "Suc_Id"), OperadoresFiltros.TIgual, New TValue(pSuc_Id))
-            sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Articulo_Id))
+            sel.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sel.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            sel.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             ' Only substitutes whose Articulo_Estado is "A" are listed. Price comes from the
             ' branch row E, maximum price from the product row F.
-            sel.Where(New TField("F", "Articulo_Estado"), OperadoresFiltros.TIgual, New TValue("A"))
+            sel.Where(New TField("F", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
 
 
             ' Visibility is tested on the base product A, not on the substitute F, with CB and B
             ' added as alternatives through WhereOR.
-            sel.WhereOR(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.TIgual, New TValue("CB"))
-            sel.WhereOR(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.TIgual, New TValue("B"))
+            sel.WhereOR(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.Igual, New TValue("CB"))
+            sel.WhereOR(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.Igual, New TValue("B"))
 
             Dim sel2 As New TQuery(Me._Transaccion.Conexion)
             With sel2
@@ -317,7 +317,7 @@ Public Class TEcoArticuloSugerido
                 .From(New TFrom(sel, "tmp"))
                 ' Keeps only the first-numbered image row per substitute. If the outer filter and
                 ' the window alias are not kept together, substitutes with several images repeat.
-                .Where(New TField("id"), OperadoresFiltros.TIgual, New TValue(1))
+                .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
 
             End With
 
@@ -408,9 +408,9 @@ Public Class TEcoArticuloSugerido
             Com.From(New TFrom("Eco_Articulo_Sugerido", "A", True))
             Com.From(New TFrom("Eco_Articulo", "B", True))
 
-            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.TIgual, New TValue(pEmp_Id))
-            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.TIgual, New TField("A", "Sustituto_Id"))
-            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.TIgual, New TField("A", "Emp_Id"))
+            Com.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Com.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Sustituto_Id"))
+            Com.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
             If Com.Open Then
                 For Each row As DataRow In Com.Data.Rows
@@ -454,7 +454,7 @@ Public Class TEcoArticuloSugerido
         Dim Sel_Id As New TQuery(_Transaccion.Conexion)
         Sel_Id.Selected(New TMax(New TField("A", "Consecutivo"), "Maximo"))
         Sel_Id.From(New TFrom("Eco_Articulo_Sugerido", "A", True))
-        Sel_Id.Where(New TField("Emp_Id"), OperadoresFiltros.TIgual, New TValue(_Cols.Emp_Id))
+        Sel_Id.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If Sel_Id.Open Then
             If IsDBNull(Sel_Id.Data.Rows(0).Item("Maximo")) Then
                 Return 1

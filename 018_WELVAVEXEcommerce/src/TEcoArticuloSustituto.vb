@@ -94,8 +94,8 @@ Public Class TEcoArticuloSustituto
             Upd.SetValue("Sustituto_Estado", New TValue(_Cols.Estado))
             Upd.SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
             Upd.SetValue("Sustituto_Fec_Actualizacion", New TValue(Now))
-            Upd.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Upd.Where(New TField("Sustituto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Sustituto_Id))
+            Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Upd.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
             If Upd.Execute() Then
                 Return True
             Else
@@ -124,8 +124,8 @@ Public Class TEcoArticuloSustituto
 
             Dim Del As New TDelete(_Transaccion.Conexion)
             Del.Table = "Eco_Articulo_Sustituto"
-            Del.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Del.Where(New TField("Sustituto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Sustituto_Id))
+            Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Del.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
             ' Only the failure case matters here. Throwing sends control to the rollback in the
             ' Catch block.
             If Del.Execute() Then
@@ -155,8 +155,8 @@ Public Class TEcoArticuloSustituto
             Qry.Selected(New TField("A", "Sustituto_Nombre"))
             Qry.Selected(New TField("A", "Sustituto_Estado"))
             Qry.From(New TFrom("Eco_Articulo_Sustituto", "A", True))
-            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Qry.Where(New TField("Sustituto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Sustituto_Id))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Qry.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))
             If Qry.Open() Then
                 If Qry.RowCount > 0 Then
                     _Eof = False
@@ -205,15 +205,15 @@ Public Class TEcoArticuloSustituto
             Qry.Selected(New TField("A", "Sustituto_Nombre", "Nombre"))
             Qry.Selected(New TField("A", "Sustituto_Estado", "Estado"))
             Qry.From(New TFrom("Eco_Articulo_Sustituto", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' For any other TipoFiltro value, only the company filter applies.
             Select Case Param.TipoFiltro
                 Case TParam.Nombre
                     ' Prefix match on the group name.
-                    Qry.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.opEmpiezaCon, New TConjunto(Param.Nombre))
+                    Qry.Where(New TField("A", "Sustituto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 Case TParam.Id
                     ' The Id filter takes its value from Param.Nombre.
-                    Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.opIgual, New TValue(Param.Nombre))
+                    Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
 
             End Select
             ' Results are ordered by group name.
@@ -255,7 +255,7 @@ Public Class TEcoArticuloSustituto
             Qry.Selected(New TField("A", "Sustituto_Nombre", "Nombre"))
             Qry.Selected(New TField("A", "Sustituto_Estado", "Estado"))
             Qry.From(New TFrom("Eco_Articulo_Sustituto", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             If Qry.Open() Then
                 For Each D As DataRow In Qry.Data.Rows
                     Dim R As New TRegEcoArticuloSustituto
@@ -285,7 +285,7 @@ Public Class TEcoArticuloSustituto
             Dim Qry_Sustituto As New TQuery(_Transaccion.Conexion)
             Qry_Sustituto.Selected(New TField("Sustituto_Id"))
             Qry_Sustituto.From(New TFrom("Eco_Articulo_Sustituto_detalle", True))
-            Qry_Sustituto.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo_Id))
+            Qry_Sustituto.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             Dim Sustitutos As String = ""
             If Qry_Sustituto.Open Then
@@ -314,16 +314,16 @@ Public Class TEcoArticuloSustituto
             Qry.From(New TFrom("Eco_Articulo", "C", True))
             Qry.From(New TFrom("Eco_Categoria_Articulo", "D", True))
 
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.opIgual, New TField("B", "Sustituto_Id"))
-            Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("C", "Articulo_Id"))
-            Qry.Where(New TField("C", "Categoria_Id"), OperadoresFiltros.opIgual, New TField("D", "Categoria_Id"))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.Igual, New TField("B", "Sustituto_Id"))
+            Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
+            Qry.Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))
             ' Leaves out the product being looked up, so only its substitutes are returned.
-            Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opDiferenteQue, New TValue(_Cols.Articulo_Id))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.opIncluidoEn, New TConjunto(Sustitutos))
+            Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(_Cols.Articulo_Id))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.En, New TConjunto(Sustitutos))
             ' Only groups whose state is "SI" are included.
-            Qry.Where(New TField("A", "Sustituto_Estado"), OperadoresFiltros.opIgual, New TValue("SI"))
+            Qry.Where(New TField("A", "Sustituto_Estado"), OperadoresFiltros.Igual, New TValue("SI"))
 
             Dim Tb As New List(Of TRegEcoArticuloSustituto)
             If Qry.Open Then
@@ -380,7 +380,7 @@ Public Class TEcoArticuloSustituto
         Dim Qry As New TQuery(_Transaccion.Conexion)
         Qry.Selected(New TMax(New TField("A", "Sustituto_Id"), "Maximo"))
         Qry.From(New TFrom("Eco_Articulo_Sustituto", "A", True))
-        Qry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
+        Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If Qry.Open Then
             ' MAX over no rows still returns one row, holding NULL. So Rows(0) exists, and DBNull
             ' means the company has no groups yet, which gives 1.

@@ -186,7 +186,7 @@ Public Class TEcoAtributo : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 Select Case Param.TipoFiltro
                     Case TParam.Nombre
-                        .Where(New TField("A", "Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                        .Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                     Case TParam.Id
                         .Where(New TField("A", "Atributo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End Select

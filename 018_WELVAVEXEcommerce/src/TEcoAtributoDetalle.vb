@@ -173,7 +173,7 @@ Public Class TEcoAtributoDetalle
             ' For any other TipoFiltro no filter is added, and values of every attribute are
             ' returned.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                ConsQ.Where(New AccesoDatos.TField("A", "Nombre"), AccesoDatos.OperadoresFiltros.Patron, New AccesoDatos.TConjunto(Param.Nombre))
+                ConsQ.Where(New AccesoDatos.TField("A", "Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 ConsQ.Where(New AccesoDatos.TField("A", "Atributo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             End If
@@ -232,7 +232,7 @@ Public Class TEcoAtributoDetalle
             ConsQ.Selected(New AccesoDatos.TField("A", "Nombre", "Nombre"))
             ConsQ.From(New AccesoDatos.TFrom("Eco_Atributo_Detalle", "A"))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                ConsQ.Where(New AccesoDatos.TField("A", "Nombre"), AccesoDatos.OperadoresFiltros.Patron, New AccesoDatos.TConjunto(Param.Nombre))
+                ConsQ.Where(New AccesoDatos.TField("A", "Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 ConsQ.Where(New AccesoDatos.TField("A", "Atributo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Id))
             End If

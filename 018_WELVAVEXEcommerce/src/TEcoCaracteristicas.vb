@@ -288,7 +288,7 @@ Public Class TEcoCaracteristicas
             Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = AccesoTablas.TParam.FilterName Then
-                Q.Where(New TField("A", "Caract_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Q.Where(New TField("A", "Caract_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = AccesoTablas.TParam.FilterCodigo Then
                 Q.Where(New TField("A", "Caract_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If

@@ -334,14 +334,14 @@ Public Class TEcoCarrito
     Public Function Lista_Detalle_Carrito_General() As List(Of TRegEcoCarrito)
         Try
             'Eco_Carrito
-            Dim Carrito As New TJoin(TTipoJoin.InnerJoin, "Eco_Carrito", "B", True)
+            Dim Carrito As New TJoin(TTipoJoin.Inner, "Eco_Carrito", "B", True)
             With Carrito
                 .Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TField("B", "Carrito_Id"))
                 .Where(New TField("B", "Socio_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Socio))
             End With
 
             'Eco_Articulo
-            Dim Articulo As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo", "C", True)
+            Dim Articulo As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "C", True)
             With Articulo
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
@@ -349,7 +349,7 @@ Public Class TEcoCarrito
 
             ' This is an inner join, so an item with no image drops out of the result, and an item
             ' with several images appears once per image.
-            Dim Imagenes As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_Imagenes", "D", True)
+            Dim Imagenes As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "D", True)
             With Imagenes
                 .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With

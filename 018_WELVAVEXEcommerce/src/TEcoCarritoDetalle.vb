@@ -91,10 +91,10 @@ Public Class TEcoCarritoDetalle
                 ' Adds Cantidad to the stored quantity instead of replacing it. Stored 2 plus
                 ' Cantidad 3 gives 5. Use Actualizar_Cantidad_Detalle to set an absolute
                 ' value.
-                .SetValue("Detalle_Cantidad", New TExpOperation(New TField("Detalle_Cantidad"), OperacionExp.opSuma, New TValue(_Cols.Cantidad)))
+                .SetValue("Detalle_Cantidad", New TExpOperation(New TField("Detalle_Cantidad"), OperacionExp.Suma, New TValue(_Cols.Cantidad)))
 
-                .Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+                .Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
                 If Not .Execute Then Throw New Exception(.MSG_Error)
 
@@ -120,9 +120,9 @@ Public Class TEcoCarritoDetalle
                 .Table = "Eco_Carrito_Detalle"
                 ' All three keys must match. A Detalle that belongs to another cart or article
                 ' deletes nothing, and that still counts as success.
-                .Where(New TField("Detalle_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Detalle))
-                .Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
-                .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+                .Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle))
+                .Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
                 If Not .Execute Then Throw New Exception(.MSG_Error)
             End With
@@ -146,21 +146,21 @@ Public Class TEcoCarritoDetalle
 
             ' Joins from the detail (A) to the article (B), the branch price (D), the images
             ' (C) and the cart (E), which is restricted to the requested branch.
-            Dim tblArt As New TJoin(TTipoJoin.JoinLeft, "Eco_Articulo", "B", true)
-            tblArt.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
+            Dim tblArt As New TJoin(TTipoJoin.Left, "Eco_Articulo", "B", true)
+            tblArt.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim tblArtIm As New TJoin(TTipoJoin.JoinInner, "Eco_Articulo_Imagenes", "C", True)
-            tblArtIm.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
-            tblArtIm.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
+            Dim tblArtIm As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "C", True)
+            tblArtIm.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
+            tblArtIm.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
 
-            Dim TblArtSuc As New TJoin(TTipoJoin.JoinLeft, "Eco_Articulo_x_Sucursal", "D", True)
-            TblArtSuc.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-            TblArtSuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("D", "Articulo_Id"))
+            Dim TblArtSuc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D", True)
+            TblArtSuc.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            TblArtSuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
-            Dim tblCart As New TJoin(TTipoJoin.JoinLeft, "Eco_Carrito", "E", True)
-            tblCart.Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            tblCart.Where(New TField("E", "Suc_id"), OperadoresFiltros.opIgual, New TValue(pSucursal))
-            tblCart.Where(New TField("E", "Carrito_Id"), OperadoresFiltros.opIgual, New TField("A", "Carrito_Id"))
+            Dim tblCart As New TJoin(TTipoJoin.Left, "Eco_Carrito", "E", True)
+            tblCart.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            tblCart.Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSucursal))
+            tblCart.Where(New TField("E", "Carrito_Id"), OperadoresFiltros.Igual, New TField("A", "Carrito_Id"))
 
             Dim QName As New TQuery(Me._Transaccion.Conexion)
 
@@ -185,9 +185,9 @@ Public Class TEcoCarritoDetalle
                 ' These conditions sit in the WHERE clause, not in the join. Lines whose
                 ' article has no company match or no branch price row are therefore excluded
                 ' despite the LEFT joins.
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpresa))
-                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucursal))
-                .Where(New TField("A", "Carrito_Id"), OperadoresFiltros.opIgual, New TValue(Me._Cols.Carrito))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucursal))
+                .Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Carrito))
 
                 Dim qPrecio As New TQuery(Me._Transaccion.Conexion)
 
@@ -202,7 +202,7 @@ Public Class TEcoCarritoDetalle
                     .From(New TFrom(QName, "tmp"))
                     ' Keeps only the first-ranked image row per article. Without this filter
                     ' an article with three images would appear three times.
-                    .Where(New TField("id"), OperadoresFiltros.opIgual, New TValue(1))
+                    .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                 End With
 
                 If qPrecio.Open Then
@@ -245,13 +245,13 @@ Public Class TEcoCarritoDetalle
                     iden = iden.Substring(0, iden.Length - 1)
                 End If
 
-                Dim tblArtSuc As New TJoin(TTipoJoin.JoinLeft, "Eco_Articulo_x_Sucursal", "B", True)
-                tblArtSuc.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-                tblArtSuc.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+                Dim tblArtSuc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "B", True)
+                tblArtSuc.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                tblArtSuc.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Dim tblArtIm As New TJoin(TTipoJoin.JoinInner, "Eco_Articulo_Imagenes", "C", True)
-                tblArtIm.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
-                tblArtIm.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
+                Dim tblArtIm As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "C", True)
+                tblArtIm.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+                tblArtIm.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
                 Dim qName As New TQuery(Me._Transaccion.Conexion)
                 With qName
@@ -264,12 +264,12 @@ Public Class TEcoCarritoDetalle
                     .From(tblArtSuc)
                     .From(tblArtIm)
 
-                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmpresaId))
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opEnlista, New TConjunto(iden))
+                    .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaId))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(iden))
                     ' Only articles with state "A" are returned. Ids that are filtered out or
                     ' have no branch price are simply missing from the result.
-                    .Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.opIgual, New TValue("A"))
-                    .Where(New TField("B", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSucursalId))
+                    .Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
+                    .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucursalId))
                 End With
 
                 Dim qPrecio As New TQuery(Me._Transaccion.Conexion)
@@ -281,7 +281,7 @@ Public Class TEcoCarritoDetalle
                     .From(New TFrom(qName, "tmp"))
                     ' Same one-row-per-article filter as in Lista, selecting the principal
                     ' image.
-                    .Where(New TField("id"), OperadoresFiltros.opIgual, New TValue(1))
+                    .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
                 End With
 
                 If qPrecio.Open Then
@@ -318,9 +318,9 @@ Public Class TEcoCarritoDetalle
             tup.Table = "Eco_Carrito_detalle"
             ' Sets the quantity outright, unlike Modify, which increments it.
             tup.SetValue("Detalle_Cantidad", New TValue(_Cols.Cantidad))
-            tup.Where(New TField("Detalle_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Detalle))
-            tup.Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
-            tup.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+            tup.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle))
+            tup.Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
+            tup.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
             If Not tup.Execute Then
                 Throw New Exception(tup.MSG_Error)
@@ -345,8 +345,8 @@ Public Class TEcoCarritoDetalle
     ''' </summary>
     Public Function Cambiar_WishList_A_Carrito(ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pSocio_Id As Long) As Boolean
         Try
-            Dim joinDet As New TJoin(TTipoJoin.JoinLeft, "Eco_Carrito_Detalle", "B", True)
-            joinDet.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.opIgual, New TField("B", "Carrito_Id"))
+            Dim joinDet As New TJoin(TTipoJoin.Left, "Eco_Carrito_Detalle", "B", True)
+            joinDet.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TField("B", "Carrito_Id"))
 
             Dim QName As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
             With QName
@@ -355,11 +355,11 @@ Public Class TEcoCarritoDetalle
                 .Selected(New TField("B", "Detalle_Cantidad"))
                 .From(New TFrom("Eco_Carrito", "A", True))
                 .From(joinDet)
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSuc_Id))
-                .Where(New TField("A", "Socio_Id"), OperadoresFiltros.opIgual, New TValue(pSocio_Id))
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
-                .Where(New TField("A", "Carrito_Tipo"), OperadoresFiltros.opIgual, New TValue("0"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("A", "Socio_Id"), OperadoresFiltros.Igual, New TValue(pSocio_Id))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
+                .Where(New TField("A", "Carrito_Tipo"), OperadoresFiltros.Igual, New TValue("0"))
             End With
 
 
@@ -374,9 +374,9 @@ Public Class TEcoCarritoDetalle
                         ' Adds exactly 1, whatever quantity the wish-list line had. An
                         ' existing 2 becomes 3. Only the first matching row is used.
                         .SetValue("Detalle_Cantidad", New TValue(1 + CInt(QName.Data.Rows(0)("Detalle_Cantidad"))))
-                        .Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(QName.Data.Rows(0)("Carrito_Id")))
-                        .Where(New TField("Detalle_Id"), OperadoresFiltros.opIgual, New TValue(QName.Data.Rows(0)("Detalle_Id")))
-                        .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+                        .Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(QName.Data.Rows(0)("Carrito_Id")))
+                        .Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(QName.Data.Rows(0)("Detalle_Id")))
+                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
                         If Not .Execute Then
                             Throw New Exception(.MSG_Error)
@@ -386,8 +386,8 @@ Public Class TEcoCarritoDetalle
                         ' must be the wish-list line, not the cart line that was just updated.
                         Dim del As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
                         del.Table = "Eco_Carrito_detalle"
-                        del.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
-                        del.Where(New TField("Detalle_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Detalle))
+                        del.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
+                        del.Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle))
 
                         If Not del.Execute Then
                             Throw New Exception(del.MSG_Error)
@@ -396,8 +396,8 @@ Public Class TEcoCarritoDetalle
                         ' In this branch Col.Carrito must already hold the destination cart
                         ' id. The line keeps its Detalle_Id and quantity.
                         .SetValue("Carrito_Id", New TValue(_Cols.Carrito))
-                        .Where(New TField("Detalle_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Detalle))
-                        .Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+                        .Where(New TField("Detalle_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Detalle))
+                        .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
                         If Not .Execute Then
                             Throw New Exception(.MSG_Error)
@@ -484,8 +484,8 @@ Public Class TEcoCarritoDetalle
             pesocarrto.Selected(New TSum(New TField("B", "Articulo_Peso_Empaque *  A.Detalle_Cantidad"), "Peso"))
             pesocarrto.From(New TFrom("Eco_Carrito_Detalle", "A", True))
             pesocarrto.From(New TFrom("Eco_Articulo", "B", True))
-            pesocarrto.Where(New TField("A", "Articulo_id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_id"))
-            pesocarrto.Where(New TField("A", "Carrito_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
+            pesocarrto.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+            pesocarrto.Where(New TField("A", "Carrito_id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
             If pesocarrto.Open Then
                 If pesocarrto.RowCount > 0 AndAlso Not IsDBNull(pesocarrto.Data.Rows(0)("Peso")) Then
                     Return pesocarrto.Data.Rows(0)("Peso")
@@ -515,7 +515,7 @@ Public Class TEcoCarritoDetalle
             Dim DEL As New TDelete(Me._Transaccion.Conexion)
             With DEL
                 .Table = "Eco_Carrito_Detalle"
-                .Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
+                .Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -537,8 +537,8 @@ Public Class TEcoCarritoDetalle
             Dim qName As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
             qName.Selected(New TField("Articulo_Id"))
             qName.From(New TFrom("Eco_carrito_Detalle", True))
-            qName.Where(New TField("Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
-            qName.Where(New TField("Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+            qName.Where(New TField("Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
+            qName.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
             If qName.Open Then
                 If qName.RowCount > 0 Then
@@ -564,16 +564,16 @@ Public Class TEcoCarritoDetalle
     ''' </summary>
     Public Function Obtener_Cantidad_Detalle_Articulo_Carrito(ByVal pSucursal_Id As Integer, ByVal pSocio_Id As Long) As Double
         Try
-            Dim TblHartosPuntos As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.JoinLeft, "Eco_Carrito", "B", True)
-            TblHartosPuntos.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.opIgual, New TField("B", "Carrito_Id"))
+            Dim TblHartosPuntos As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Eco_Carrito", "B", True)
+            TblHartosPuntos.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TField("B", "Carrito_Id"))
 
             Dim qPuntos As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
             With qPuntos
                 .Selected(New TField("A", "Detalle_Cantidad"))
-                .Where(New TField("B", "Suc_id"), OperadoresFiltros.opIgual, New TValue(pSucursal_Id))
-                .Where(New TField("B", "Socio_Id"), OperadoresFiltros.opIgual, New TValue(pSocio_Id))
-                .Where(New TField("B", "Carrito_Tipo"), OperadoresFiltros.opIgual, New TValue(0))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+                .Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSucursal_Id))
+                .Where(New TField("B", "Socio_Id"), OperadoresFiltros.Igual, New TValue(pSocio_Id))
+                .Where(New TField("B", "Carrito_Tipo"), OperadoresFiltros.Igual, New TValue(0))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
                 .From(New TFrom("Eco_Carrito_Detalle", "A", True))
                 .From(TblHartosPuntos)
             End With
@@ -640,11 +640,11 @@ Public Class TEcoCarritoDetalle
         qExists.Selected(New TField("B", "Detalle_Cantidad"))
         qExists.From(New TFrom("Eco_Carrito", "A", True))
         qExists.From(New TFrom("Eco_Carrito_Detalle", "B", True))
-        qExists.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.opIgual, New TField("B", "Carrito_Id"))
+        qExists.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TField("B", "Carrito_Id"))
         ' Filters by Col.Carrito. For wish-list calls (Carrito ≤ 0) the lookup runs against
         ' that same id.
-        qExists.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Carrito))
-        qExists.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Articulo))
+        qExists.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Carrito))
+        qExists.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo))
 
         If qExists.Open Then
             If qExists.RowCount > 0 Then

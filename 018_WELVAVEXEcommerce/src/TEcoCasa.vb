@@ -164,7 +164,7 @@ Public Class TEcoCasa
             ' Nombre matches the name as a regular expression, and Id compares Casa_Id with the
             ' value held in Param.Nombre. Any other filter type lists every house of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                oQuery.Where(New TField("A", "Casa_Nombre"), OperadoresFiltros.ComoExpresionRegular, New TConjunto(Param.Nombre))
+                oQuery.Where(New TField("A", "Casa_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 oQuery.Where(New TField("A", "Casa_Id"), OperadoresFiltros.igual, New TValue(Param.Nombre))
             End If

@@ -279,8 +279,8 @@ Public Class TEcoCategoriaArticulo
     Public Function Lista_Ecommerce() As List(Of TRegEcoCategoriaArticulo)
         Try
             Dim lista As New List(Of TRegEcoCategoriaArticulo)
-            Dim joinCat As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "AxS", True)
-            Dim joinArt As New TJoin(TTipoJoin.LeftJoin, "Eco_Categoria_Articulo", "C", True)
+            Dim joinCat As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "AxS", True)
+            Dim joinArt As New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C", True)
 
             joinCat.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             joinCat.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
@@ -300,12 +300,12 @@ Public Class TEcoCategoriaArticulo
             query.From(joinArt)
 
             query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
+            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
             ' Because this condition is in the WHERE clause, articles with no matching category
             ' row are dropped.
             query.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             query.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
-            query.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.LIKE, New TConjunto("'CB', 'BU'"))
+            query.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.Parecido, New TConjunto("'CB', 'BU'"))
 
             query.GroupBy("A", "Categoria_Id")
             query.GroupBy("C", "Categoria_Nombre")
@@ -338,8 +338,8 @@ Public Class TEcoCategoriaArticulo
     Public Function Cosultar_Categoria_Nombre_Articulo(pArticulo As String, pSuc_Id As Integer) As List(Of TRegEcoCategoriaArticulo)
         Try
             Dim lista As New List(Of TRegEcoCategoriaArticulo)
-            Dim join1 As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo", "B", True)
-            Dim join2 As New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "C", True)
+            Dim join1 As New TJoin(TTipoJoin.Left, "Eco_Articulo", "B", True)
+            Dim join2 As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "C", True)
 
             join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             join1.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("B", "Categoria_Id"))
@@ -366,7 +366,7 @@ Public Class TEcoCategoriaArticulo
             ' number on .5. For example, 6 characters gives 4.2, so 4; 5 gives 3.5, so 4; 15 gives
             ' 10.5, so 10. An empty pArticulo gives 0. A null pArticulo throws here, ends in the
             ' Catch and returns Nothing.
-            query.Where(New TField("CA", "Score"), OperadoresFiltros.Mayor_Igual_que, New TValue(Convert.ToInt32(pArticulo.Length() * 0.7)))
+            query.Where(New TField("CA", "Score"), OperadoresFiltros.MayorOIgual, New TValue(Convert.ToInt32(pArticulo.Length() * 0.7)))
 
             ' Filtering on B and C columns in the WHERE clause drops categories that have no
             ' matching article or branch row.

@@ -219,7 +219,7 @@ Public Class TEcoDepartamento
             ' Any other TipoFiltro filters by company only and returns all of that company's
             ' departments.
             If Param.TipoFiltro = TParam.Descripcion Then
-                vqry.Where(New TField("A", "Depto_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                vqry.Where(New TField("A", "Depto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             ElseIf Param.TipoFiltro = TParam.Id Then
                 ' Param.Nombre is compared against Depto_Id in this case.

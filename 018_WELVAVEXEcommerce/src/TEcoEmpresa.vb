@@ -253,7 +253,7 @@ Public Class TEcoEmpresa
             If Param.TipoFiltro = TParam.Id Then
                 Consulta.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Emp_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Emp_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Consulta.OrdenBy("A", "Emp_Nombre", TipoOrden.Ascendente)
 

@@ -179,7 +179,7 @@ Public Class TEcoGastoEnvio
         Dim tables As AccesoDatos.TJoin
         Try
             Comp_Lista = New List(Of TRegEcoGastoEnvio)
-            tables = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Eco_Sucursal", "B", True)
+            tables = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Eco_Sucursal", "B", True)
             tables.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
             tables.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
 
@@ -198,7 +198,7 @@ Public Class TEcoGastoEnvio
             End If
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Sql.Where(New AccesoDatos.TField("A", "Gasto_Nombre"), AccesoDatos.OperadoresFiltros.Contiene, New AccesoDatos.TConjunto(Param.Nombre))
+                Sql.Where(New AccesoDatos.TField("A", "Gasto_Nombre"), AccesoDatos.OperadoresFiltros.Parecido, New AccesoDatos.TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 Sql.Where(New AccesoDatos.TField("A", "Gasto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Param.Nombre))
             End If
@@ -206,7 +206,7 @@ Public Class TEcoGastoEnvio
             ' Only branches flagged as e-commerce are listed. Because this filter is on the
             ' left-joined branch table, rules without a matching branch row are dropped as well.
             Sql.Where(New AccesoDatos.TField("B", "Suc_Ecommerce"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(1))
-            Sql.OrdenBy(New AccesoDatos.TField("A", "Gasto_Nombre"), AccesoDatos.TipoOrden.ASC)
+            Sql.OrdenBy(New AccesoDatos.TField("A", "Gasto_Nombre"), AccesoDatos.TipoOrden.Ascendente)
 
             If Sql.Open Then
                 ' No rows and a failed query both return Nothing rather than an empty list, so
@@ -244,7 +244,7 @@ Public Class TEcoGastoEnvio
         Dim tables As AccesoDatos.TJoin
         Try
             Comp_Lista = New List(Of TRegEcoGastoEnvio)
-            tables = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Eco_Sucursal", "B", True)
+            tables = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Eco_Sucursal", "B", True)
             tables.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
             tables.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
 
@@ -297,7 +297,7 @@ Public Class TEcoGastoEnvio
         Try
             Reg = Nothing
 
-            Tabla = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Eco_Gasto_Envio", "B", True)
+            Tabla = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Eco_Gasto_Envio", "B", True)
             Tabla.Where(New AccesoDatos.TField("A", "Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
             Tabla.Where(New AccesoDatos.TField("A", "Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
             Tabla.Where(New AccesoDatos.TField("A", "Gasto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Gasto_Id"))
@@ -331,7 +331,7 @@ Public Class TEcoGastoEnvio
     ''' Shipping costs assigned to any location under the given first two levels, one per Gasto_Id.
     ''' </summary>
     Public Function Consultar_Gastos_Por_Niveles(ByVal pEmp_Id As Integer, ByVal pNivelUno As Integer, ByVal pNivelDos As Integer) As List(Of TRegEcoGastoEnvio)
-        Dim Tabla As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Eco_Gasto_Envio", "B", True)
+        Dim Tabla As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Eco_Gasto_Envio", "B", True)
         Tabla.Where(New AccesoDatos.TField("A", "Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
         Tabla.Where(New AccesoDatos.TField("A", "Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
         Tabla.Where(New AccesoDatos.TField("A", "Gasto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Gasto_Id"))
@@ -359,7 +359,7 @@ Public Class TEcoGastoEnvio
         Dim Tabla As AccesoDatos.TJoin
 
         Try
-            Tabla = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.LeftJoin, "Eco_Sucursal", "B", True)
+            Tabla = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, "Eco_Sucursal", "B", True)
             Tabla.Where(New AccesoDatos.TField("A", "Emp_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
             Tabla.Where(New AccesoDatos.TField("A", "Suc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Id"))
 

@@ -53,8 +53,8 @@ Public Class TEcoGastoEnvioXNivel2
             QueryT.SetValue("Nivel2_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_Id))
             ' The filter is company and rule only, so every zone row of that rule receives these
             ' Nivel1_Id and Nivel2_Id values.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
             If QueryT.Execute Then
                 Return True
             Else
@@ -73,10 +73,10 @@ Public Class TEcoGastoEnvioXNivel2
             Dim QueryT As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             QueryT.Table = "Eco_Gasto_Envio_X_Nivel2"
             ' All four key columns are matched, so only one zone row of the rule is deleted.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_Id))
             If QueryT.Execute Then
                 Return True
             Else
@@ -99,8 +99,8 @@ Public Class TEcoGastoEnvioXNivel2
             QueryT.Selected(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Id"))
             QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Nivel2", "A", True))
             ' Company and rule can match several zone rows. Record_Load reads only the first.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
             If QueryT.Open Then
                 If QueryT.RowCount > 0 Then
                     _Eof = False
@@ -146,9 +146,9 @@ Public Class TEcoGastoEnvioXNivel2
             QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Nivel2", "A", True))
             ' Only rule number and first-level zone are selected, so Nivel2_Id and the names stay
             ' at their defaults in each record.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
+                QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Nombre))
             End If
             QueryT.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
             If QueryT.Open Then
@@ -189,14 +189,14 @@ Public Class TEcoGastoEnvioXNivel2
             QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Nivel2", "A", True))
             QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Nivel1", "B", True))
             QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Nivel2", "C", True))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(pGasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pGasto_Id))
             ' These conditions act as inner joins: rows whose zone ids have no match in Eco_Nivel1
             ' or Eco_Nivel2 are left out.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TField("A", "Nivel1_Id"))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Nivel1_Id"))
             ' The second-level zone must belong to the same first-level zone as the mapping row.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TField("C", "Nivel1_Id"))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("C", "Nivel2_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Id"))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("B", "Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("C", "Nivel1_Id"))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("C", "Nivel2_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Id"))
             If QueryT.Open Then
                 If QueryT.RowCount > 0 Then
                     For Each rows As DataRow In QueryT.Data.Rows
@@ -230,8 +230,8 @@ Public Class TEcoGastoEnvioXNivel2
             QueryT.Table = "Eco_Gasto_Envio_X_Nivel2"
             ' Company (from Col) and rule number are matched, so only this company's rows with
             ' this rule number are deleted.
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(pGasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pGasto_Id))
             If QueryT.Execute Then
                 Return True
             Else
@@ -267,7 +267,7 @@ Public Class TEcoGastoEnvioXNivel2
         Dim QueryT As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
         QueryT.Selected(New WELVAVEX.AccesoDatos.TMax(New WELVAVEX.AccesoDatos.TField("A", "Gasto_Id"), "Maximo"))
         QueryT.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Gasto_Envio_X_Nivel2", "A", True))
-        QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros._Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+        QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
         If QueryT.Open Then
             ' MAX over no rows yields DBNull, so a company's first rule gets 1.
             If IsDBNull(QueryT.Data.Rows(0).Item("Maximo")) Then

@@ -109,19 +109,19 @@ Public Class TEcoHistorialSocioArticulo
 
             Dim tListaRetorno As New List(Of TRegEcoHistorialSocioArticulo)()
 
-            Dim tJoin As New TJoin(TTipoJoin.Inner_Join, "Eco_Articulo", "B", True)
+            Dim tJoin As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "B", True)
             With tJoin
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
-            Dim tJoin1 As New TJoin(TTipoJoin.Join, "Eco_Articulo_Imagenes", "C", True)
+            Dim tJoin1 As New TJoin(TTipoJoin.Inner, "Eco_Articulo_Imagenes", "C", True)
             With tJoin1
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
-            Dim tJoin2 As New TJoin(TTipoJoin.Inner_Join, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim tJoin2 As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
             With tJoin2
                 .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))

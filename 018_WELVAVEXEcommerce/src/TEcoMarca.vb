@@ -164,7 +164,7 @@ Public Class TEcoMarca
             pSql.From(New TFrom("Eco_Marca", "A", True))
             pSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                pSql.Where(New TField("A", "Marca_Nombre"), OperadoresFiltros.Que_Empiecen_Con, New TConjunto(Param.Nombre))
+                pSql.Where(New TField("A", "Marca_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 pSql.Where(New TField("A", "Marca_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If

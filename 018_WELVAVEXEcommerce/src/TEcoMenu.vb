@@ -63,17 +63,17 @@ Public Class TEcoMenu
         Try
             Dim Menu As List(Of TRegEcoMenu) = New List(Of TRegEcoMenu)
 
-            Dim Join1 = New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "AxS", True)
+            Dim Join1 = New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "AxS", True)
             Join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             Join1.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucursalID))
             Join1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
             Join1.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim Join2 = New TJoin(TTipoJoin.LeftJoin, "Eco_Categoria_Articulo", "C", True)
+            Dim Join2 = New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C", True)
             Join2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             Join2.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim Join3 = New TJoin(TTipoJoin.LeftJoin, "Eco_SubCategoria_Articulo", "S", True)
+            Dim Join3 = New TJoin(TTipoJoin.Left, "Eco_SubCategoria_Articulo", "S", True)
             Join3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             Join3.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("S", "Categoria_Id"))
             Join3.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
@@ -93,9 +93,9 @@ Public Class TEcoMenu
             TQ_Searh.From(Join3)
 
             TQ_Searh.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaID))
-            TQ_Searh.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.MayorQue, New TValue("''"))
+            TQ_Searh.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Mayor, New TValue("''"))
             TQ_Searh.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
-            TQ_Searh.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.In, New TConjunto("'CB', 'BU'"))
+            TQ_Searh.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.En, New TConjunto("'CB', 'BU'"))
             ' Filtering on the joined category in the WHERE drops articles that have no category
             ' row or an inactive one.
             TQ_Searh.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
@@ -164,17 +164,17 @@ Public Class TEcoMenu
         Try
             Dim Menu As List(Of TRegEcoMenu) = New List(Of TRegEcoMenu)
 
-            Dim Join1 = New TJoin(TTipoJoin.LeftJoin, "Eco_Articulo_x_Sucursal", "AxS", True)
+            Dim Join1 = New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "AxS", True)
             Join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             Join1.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucursalID))
             Join1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
             Join1.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim Join2 = New TJoin(TTipoJoin.LeftJoin, "Eco_Categoria_Articulo", "C", True)
+            Dim Join2 = New TJoin(TTipoJoin.Left, "Eco_Categoria_Articulo", "C", True)
             Join2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             Join2.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim Join3 = New TJoin(TTipoJoin.LeftJoin, "Eco_Departamento", "D", True)
+            Dim Join3 = New TJoin(TTipoJoin.Left, "Eco_Departamento", "D", True)
             Join3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Join3.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("D", "Depto_Id"))
 
@@ -191,9 +191,9 @@ Public Class TEcoMenu
             TQ_Searh.From(Join3)
 
             TQ_Searh.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaID))
-            TQ_Searh.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.MayorQue, New TValue("''"))
+            TQ_Searh.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Mayor, New TValue("''"))
             TQ_Searh.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
-            TQ_Searh.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.In, New TConjunto("'CB', 'BU'"))
+            TQ_Searh.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.En, New TConjunto("'CB', 'BU'"))
             TQ_Searh.Where(New TField("C", "Categoria_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             TQ_Searh.Where(New TField("D", "Depto_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             TQ_Searh.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))

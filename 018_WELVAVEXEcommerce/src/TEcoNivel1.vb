@@ -182,7 +182,7 @@ Public Class TEcoNivel1
             ' Any other TipoFiltro adds no extra condition and lists every entry of the company.
             Select Case Param.TipoFiltro
                 Case TParam.Nombre
-                    Consulta.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Comience_con, New TConjunto(Param.Nombre))
+                    Consulta.Where(New TField("A", "Nivel1_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ' For a code search the id is matched against Param.Nombre, so the caller passes
                 ' the code in that field.
                 Case TParam.Codigo
@@ -328,7 +328,7 @@ Public Class TEcoNivel1
         Try
 
             Dim Lista As New List(Of TRegEcoNivel1)
-            Dim JoinSuc As New TJoin(TTipoJoin.LeftJoin, "Eco_Sucursal ", "B", True)
+            Dim JoinSuc As New TJoin(TTipoJoin.Left, "Eco_Sucursal ", "B", True)
             With JoinSuc
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("A", "Nivel1_id"))

@@ -167,7 +167,7 @@ Public Class TEcoNivel2
             ' Nombre does a pattern match on the name. Codigo compares the id with the text held
             ' in Param.Nombre. Any other filter type limits only by company and parent.
             If Param.TipoFiltro = TParam.Nombre Then
-                LQuery.Where(New TField("A", "Nivel2_Nombre"), TOperator.Como, New TConjunto(Param.Nombre))
+                LQuery.Where(New TField("A", "Nivel2_Nombre"), TOperator.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 LQuery.Where(New TField("A", "Nivel2_id"), TOperator.Igual, New TValue(Param.Nombre))
             End If
@@ -310,7 +310,7 @@ Public Class TEcoNivel2
     Public Function Lista_Por_UbicacionRecogerTienda(pEmp_Id As Integer, pNivel1_Id As Integer) As System.Collections.Generic.List(Of TRegEcoNivel2)
         Try
             Dim LListEcoNivel2 As New System.Collections.Generic.List(Of TRegEcoNivel2)
-            Dim LJoin As New TJoin(TTipoJoin._left, "Eco_Sucursal ", "B", True)
+            Dim LJoin As New TJoin(TTipoJoin.Left, "Eco_Sucursal ", "B", True)
             With LJoin
                 .Where(New TField("B", "Emp_Id"), TOperator.Igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Nivel1_id"), TOperator.Igual, New TField("A", "Nivel1_id"))

@@ -229,7 +229,7 @@ Public Class TEcoNivel3
             objQuery1.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel2))
 
             If Param.TipoFiltro = TParam.PorDescripcion Then
-                objQuery1.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                objQuery1.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.PorCodigo Then
                 ' In code mode the id is compared against Param.Nombre, so the code is passed in
                 ' the Nombre field.
@@ -383,11 +383,11 @@ Public Class TEcoNivel3
             Dim Lista As New List(Of TRegEcoNivel3)
 
             '   - Objeto para tener la estruura adecuada.
-            Dim objFrom_Join1 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Nivel1", "B", True)
+            Dim objFrom_Join1 As New TJoin(TTipoJoin.Left, "Eco_Nivel1", "B", True)
             objFrom_Join1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             objFrom_Join1.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("A", "Nivel1_id"))
 
-            Dim objFrom_Join2 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Nivel2", "C", True)
+            Dim objFrom_Join2 As New TJoin(TTipoJoin.Left, "Eco_Nivel2", "C", True)
             objFrom_Join2.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             objFrom_Join2.Where(New TField("C", "Nivel1_id"), OperadoresFiltros.Igual, New TField("A", "Nivel1_id"))
             objFrom_Join2.Where(New TField("C", "Nivel2_id"), OperadoresFiltros.Igual, New TField("A", "Nivel2_id"))
@@ -453,7 +453,7 @@ Public Class TEcoNivel3
             Dim Lista As New List(Of TRegEcoNivel3)
 
             '   - Creando el query con las tablas ya uniodas.
-            Dim objFrom_Join As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Sucursal ", "B", True)
+            Dim objFrom_Join As New TJoin(TTipoJoin.Left, "Eco_Sucursal ", "B", True)
             With objFrom_Join
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("A", "Nivel1_id"))

@@ -55,16 +55,16 @@ Public Class TEcoOrden
     Public Function Lista(ByVal pEmp_Id As Integer, ByVal pSuc_Id As Integer, ByVal pVenta_Id As Long, ByVal pSocio_Id As Long) As List(Of TRegEcoOrden)
         Try
 
-            Dim JTmp1 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Detalle", "B", True)
+            Dim JTmp1 As New TJoin(TTipoJoin.Left, "Eco_Venta_Detalle", "B", True)
             JTmp1.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
 
-            Dim JTmp2 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_Imagenes", "C", True)
+            Dim JTmp2 As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "C", True)
             JTmp2.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
 
-            Dim JTmp4 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Pago", "D", True)
+            Dim JTmp4 As New TJoin(TTipoJoin.Left, "Eco_Venta_Pago", "D", True)
             JTmp4.Where(New TField("A", "Venta_id"), TOperador.Igual, New TField("D", "Venta_id"))
 
-            Dim JTmp5 As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Tipo_Tarjeta", "E", True)
+            Dim JTmp5 As New TJoin(TTipoJoin.Left, "Eco_Tipo_Tarjeta", "E", True)
             JTmp5.Where(New TField("D", "Tipo_Id"), TOperador.Igual, New TField("E", "Tipo_Id"))
 
             Dim SelEstados As New TQuery(_Transaccion.Conexion)
@@ -200,7 +200,7 @@ Public Class TEcoOrden
 
             Dim Lst As New List(Of TRegEcoOrden)
 
-            Dim JOrdenPago As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Pago", "B", True)
+            Dim JOrdenPago As New TJoin(TTipoJoin.Left, "Eco_Venta_Pago", "B", True)
             JOrdenPago.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
 
 
@@ -405,13 +405,13 @@ Public Class TEcoOrden
 
             Dim Lst As New List(Of TRegEcoOrden)
 
-            Dim JDetalle As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Venta_Detalle", "B", True)
+            Dim JDetalle As New TJoin(TTipoJoin.Left, "Eco_Venta_Detalle", "B", True)
             JDetalle.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
 
-            Dim JImagenes As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_Imagenes", "C", True)
+            Dim JImagenes As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "C", True)
             JImagenes.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
 
-            Dim JEmpSuc As New TJoin(TTipoJoin.LEFT_JOIN, "Eco_Articulo_x_Sucursal", "D", True)
+            Dim JEmpSuc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D", True)
             With JEmpSuc
                 .Where(New TField("D", "Emp_Id"), TOperador.Igual, New TField("A", "Emp_Id"))
                 .Where(New TField("D", "Suc_Id"), TOperador.Igual, New TField("A", "Suc_Id"))

@@ -220,7 +220,7 @@ Public Class TEcoPromocion
         _Cols.Emp_Id = Param.Empresa
         Dim Tabla As TQuery = Consulta()
         If Param.TipoFiltro = TParam.Nombre Then
-            Tabla.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Que_Empiecen_Con, New TConjunto(Param.Nombre))
+            Tabla.Where(New TField("A", "Promocion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
         ElseIf Param.TipoFiltro = TParam.Codigo Then
             Tabla.Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
         End If

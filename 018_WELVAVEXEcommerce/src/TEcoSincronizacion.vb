@@ -107,7 +107,7 @@ Public Class TEcoSincronizacion
             ' An empty name returns every configured table. The filter compares the
             ' upper-cased column with the upper-cased pTabla_Nombre, so the name matches in
             ' any case.
-            _TablaConfiguracion = Sincronizar_Tablas_ConsultarTablas(pTabla_Nombre, TipoOrden.ASC)
+            _TablaConfiguracion = Sincronizar_Tablas_ConsultarTablas(pTabla_Nombre, TipoOrden.Ascendente)
 
             If Not IsNothing(_TablaConfiguracion) AndAlso _TablaConfiguracion.Rows.Count > 0 Then
                 _Data = Nothing
@@ -208,7 +208,7 @@ Public Class TEcoSincronizacion
                 Dim ArticuloEstado As New TCase(Nothing, New TValue("I"), "Articulo_Estado")
 
                 'The Articulo_Estado is Valid Venta inside the Datacenter and can be sale on line
-                ArticuloEstado.AddWhen(New TExpOperation(New TField("A", "Articulo_Activo_Venta"), OperacionExp.IgualA, New TField("A", "Articulo_Venta_Ecommerce")), OperadoresFiltros.IGUAL, New TValue(1), New TValue("A"))
+                ArticuloEstado.AddWhen(New TExpOperation(New TField("A", "Articulo_Activo_Venta"), OperacionExp.BitAnd, New TField("A", "Articulo_Venta_Ecommerce")), OperadoresFiltros.IGUAL, New TValue(1), New TValue("A"))
 
                 Queryx.Selected(ArticuloEstado)
             End If
@@ -230,7 +230,7 @@ Public Class TEcoSincronizacion
                     Dim _Llave1 As String() = JoinCampos1(0).Split(",")
                     Dim _Llave2 As String() = JoinCampos2(0).Split(",")
 
-                    Dim xJoin1 As New TJoin(TTipoJoin.RIGHT_JOIN, pTabla_Join1_Nombre, "B", True)
+                    Dim xJoin1 As New TJoin(TTipoJoin.Right, pTabla_Join1_Nombre, "B", True)
                     ' Columns pair by position, so the origin list needs at least as many
                     ' entries as the join1 list.
                     For i As Integer = 0 To _Llave2.Count - 1
@@ -260,7 +260,7 @@ Public Class TEcoSincronizacion
 
                         Dim _Llave3 As String() = pTabla_Join2_Llaves.Split("|")(0).Split(",")
 
-                        Dim xJoin2 As New TJoin(TTipoJoin.RIGHT_JOIN, pTabla_Join2_Nombre, "C", True)
+                        Dim xJoin2 As New TJoin(TTipoJoin.Right, pTabla_Join2_Nombre, "C", True)
                         For i As Integer = 0 To _Llave3.Count - 1
                             xJoin2.Where(New TField("C", _Llave3(i)), OperadoresFiltros.IGUAL, New TField(_SegundoJoin, _SegundoAlias(i)))
                         Next
@@ -325,9 +325,9 @@ Public Class TEcoSincronizacion
             ' give up to 500 rows starting at 1200. An empty sequence name splits to one empty
             ' entry and takes the unbatched branch.
             If pMaximo > 0 AndAlso ConsecutivosUnicos.Count = 1 AndAlso Not String.IsNullOrEmpty(ConsecutivosUnicos(0)) Then
-                Queryx.Where(New TField("A", ConsecutivosUnicos(0)), OperadoresFiltros.MAYOR_IGUAL_QUE, New TValue(_Consecutivo))
+                Queryx.Where(New TField("A", ConsecutivosUnicos(0)), OperadoresFiltros.MayorOIgual, New TValue(_Consecutivo))
                 Queryx.Top = pMaximo
-                Queryx.OrdenBy("A", ConsecutivosUnicos(0), TipoOrden.ASC)
+                Queryx.OrdenBy("A", ConsecutivosUnicos(0), TipoOrden.Ascendente)
             Else
                 Queryx.Top = 0
             End If
@@ -407,7 +407,7 @@ Public Class TEcoSincronizacion
                     End If
 
                 Case Else
-                    pQuery.Where(New TField(pAlias, pFiltroNombre), OperadoresFiltros.MAYOR_IGUAL_QUE, New TValue(pFechaUltimaSinc))
+                    pQuery.Where(New TField(pAlias, pFiltroNombre), OperadoresFiltros.MayorOIgual, New TValue(pFechaUltimaSinc))
             End Select
         ElseIf ArrayValores.Count = 2 Then
             pQuery.Where(New TField(pAlias, ArrayValores(0)), OperadoresFiltros.IGUAL, New TValue(ArrayValores(1)))
@@ -520,7 +520,7 @@ Public Class TEcoSincronizacion
 
                 Dim _TablaConfiguracion As DataTable
                 ' Descending Tabla_Orden visits tables in the reverse of the copy order.
-                _TablaConfiguracion = Sincronizar_Tablas_ConsultarTablas(String.Empty, TipoOrden.DES)
+                _TablaConfiguracion = Sincronizar_Tablas_ConsultarTablas(String.Empty, TipoOrden.Descendente)
 
                 If Not IsNothing(_TablaConfiguracion) AndAlso _TablaConfiguracion.Rows.Count > 0 Then
                     _Data = Nothing
@@ -556,7 +556,7 @@ Public Class TEcoSincronizacion
             ' The delete targets Tabla_Destino_Nombre on the destination connection, so the
             ' store table must carry the sequence column.
             Delete.Table = pTabla_Nombre
-            Delete.Where(New TField(Tabla_Nombre_Consecutivo), OperadoresFiltros.IN, New TConjunto(Consecutivos))
+            Delete.Where(New TField(Tabla_Nombre_Consecutivo), OperadoresFiltros.En, New TConjunto(Consecutivos))
             If Delete.Execute Then
                 Return True
             End If

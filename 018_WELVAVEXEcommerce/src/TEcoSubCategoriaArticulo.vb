@@ -294,20 +294,20 @@ Public Class TEcoSubCategoriaArticulo
 
             Dim Lista_SubCats As New List(Of TRegEcoSubCategoriaArticulo)
 
-            Dim oJoinCan As New TJoin(TTipoJoin.Inner_Join, "Eco_Articulo_x_Sucursal", "AxS", True)
+            Dim oJoinCan As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "AxS", True)
             oJoinCan.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             oJoinCan.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
             oJoinCan.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim oJoinDpto As New TJoin(TTipoJoin.Inner_Join, "Eco_Departamento", "D", True)
+            Dim oJoinDpto As New TJoin(TTipoJoin.Inner, "Eco_Departamento", "D", True)
             oJoinDpto.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             oJoinDpto.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("D", "Depto_Id"))
 
-            Dim oJoinCat As New TJoin(TTipoJoin.Inner_Join, "Eco_Categoria_Articulo", "C", True)
+            Dim oJoinCat As New TJoin(TTipoJoin.Inner, "Eco_Categoria_Articulo", "C", True)
             oJoinCat.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             oJoinCat.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
 
-            Dim oJoinSubCat As New TJoin(TTipoJoin.Inner_Join, "Eco_SubCategoria_Articulo", "S", True)
+            Dim oJoinSubCat As New TJoin(TTipoJoin.Inner, "Eco_SubCategoria_Articulo", "S", True)
             oJoinSubCat.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             oJoinSubCat.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("S", "Categoria_Id"))
             oJoinSubCat.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
@@ -339,10 +339,10 @@ Public Class TEcoSubCategoriaArticulo
             End If
 
             oT.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
-            oT.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Distinto, New TValue(""))
+            oT.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
             oT.Where(New TField("A", "Articulo_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             ' Only articles whose visibility is one of these two codes are counted.
-            oT.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.Incluido, New TConjunto("'CB', 'BU'"))
+            oT.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.En, New TConjunto("'CB', 'BU'"))
             oT.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
             ' Combined with the next condition, an article counts when it has stock or is flagged
             ' to stay visible without stock.
@@ -356,7 +356,7 @@ Public Class TEcoSubCategoriaArticulo
             oT.GroupBy("S", "SubCategoria_Etiqueta_Titulo")
             oT.GroupBy("A", "Categoria_Id")
 
-            oT.OrdenBy("S", "SubCategoria_Nombre", TipoOrden.Asc)
+            oT.OrdenBy("S", "SubCategoria_Nombre", TipoOrden.Ascendente)
 
             If oT.Open Then
                 For Each Datos As DataRow In oT.Data.Rows

@@ -258,12 +258,12 @@ Public Class TEcoSucursal
             _Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                _Tabla.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                _Tabla.Where(New TField("A", "Suc_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.ID Then
                 _Tabla.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
 
-            _Tabla.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascending)
+            _Tabla.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
 
 
             If _Tabla.Open Then
@@ -536,12 +536,12 @@ Public Class TEcoSucursal
             ' The same parameter table is left-joined twice, once per parameter name, to turn the
             ' Latitud and Longitud rows into two columns. The name test sits in the join, not in
             ' WHERE, so branches without coordinates are still returned.
-            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Eco_Parametro_Sucursal", "B", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Eco_Parametro_Sucursal", "B", True)
             Join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Join1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             Join1.Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Latitud"))
 
-            Dim Join2 As New TJoin(TTipoJoin.LeftJoin, "Eco_Parametro_Sucursal", "C", True)
+            Dim Join2 As New TJoin(TTipoJoin.Left, "Eco_Parametro_Sucursal", "C", True)
             Join2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             Join2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             Join2.Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Longitud"))

@@ -169,7 +169,7 @@ Public Class TEcoTipoTarjeta
             _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
                 ' Name filtering matches any name containing the text.
-                _Query.Where(New TField("A", "Tipo_Nombre"), OperadoresFiltros.Contiene_el_texto, New TConjunto(Param.Nombre))
+                _Query.Where(New TField("A", "Tipo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 ' The id filter takes its value from Param.Nombre.
                 _Query.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))

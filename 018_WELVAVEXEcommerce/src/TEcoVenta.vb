@@ -126,12 +126,12 @@ Public Class TEcoVenta
     ''' Lines of the cart with the branch price (AxS_Precio1), as sale lines.
     ''' </summary>
     Public Function Consultar_Articulo_Carrito_Detalle_Venta(pSuc_Id As Integer, pCarrito As Integer) As List(Of TRegEcoVentaDetalle)
-        Dim J As New TJoin(TTipoJoin.InnerJoin, "Eco_Carrito", "B", True)
+        Dim J As New TJoin(TTipoJoin.Inner, "Eco_Carrito", "B", True)
         J.Where(New TField("A", "Carrito_Id"), OperadoresFiltros.Igual, New TField("B", "Carrito_Id"))
-        Dim JArt As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo", "C", True)
+        Dim JArt As New TJoin(TTipoJoin.Inner, "Eco_Articulo", "C", True)
         JArt.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
         JArt.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
-        Dim JSuc As New TJoin(TTipoJoin.InnerJoin, "Eco_Articulo_x_Sucursal", "D", True)
+        Dim JSuc As New TJoin(TTipoJoin.Inner, "Eco_Articulo_x_Sucursal", "D", True)
         JSuc.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
         JSuc.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
         Dim Q As New TQuery(Me._Transaccion.Conexion)
@@ -158,7 +158,7 @@ Public Class TEcoVenta
     ''' Payment of the sale that carries delivery order pOrden_Id of call center pCC_Id.
     ''' </summary>
     Public Function Venta_Datos_Pago(pEmp_Id As Integer, pCC_Id As Integer, pOrden_Id As Long) As TRegEcoVentaPago
-        Dim J As New TJoin(TTipoJoin.InnerJoin, "Eco_Venta_Encabezado", "B", True)
+        Dim J As New TJoin(TTipoJoin.Inner, "Eco_Venta_Encabezado", "B", True)
         J.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         J.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
         J.Where(New TField("A", "Venta_Id"), OperadoresFiltros.Igual, New TField("B", "Venta_Id"))

@@ -104,8 +104,8 @@ Public Class TEcoZona
 
 
             _Qry.From(New WELVAVEX.AccesoDatos.TFrom("Eco_Zona", "A", True))
-            _Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
-            _Qry.Where(New TField("A", "CC_id"), OperadoresFiltros._igual_, New WELVAVEX.AccesoDatos.TValue(pCC_Id))
+            _Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEmp_Id))
+            _Qry.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pCC_Id))
             ' Rows are read back by column name, so "Zona_id" and "Zona_Descripcion" must
             ' match the fields selected above.
             If _Qry.Open Then
@@ -225,7 +225,7 @@ Public Class TVentaEstadoHistorico
             qry.Selected(New TField("Estado_Comentario"))
 
             qry.From(New TFrom("Eco_Venta_Historial_Estado", True))
-            qry.Where(New TField("Venta_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Venta))
+            qry.Where(New TField("Venta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Venta))
 
             Dim resultado As New List(Of TRegEcoVentaEstadoHistorico)
             If (qry.Open) Then

@@ -109,7 +109,7 @@ Partial Public Class TEcoArticulo
                     .From(TJoinSucursal)
                     .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(Me._Cols.Emp_Id))
                     .Where(New AccesoDatos.TField("D", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField(CStr(pSuc_Id)))
-                    .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Contenido, New AccesoDatos.TField(sqlArticulos))
+                    .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TField(sqlArticulos))
                     .Where(New AccesoDatos.TField("A", "Articulo_Estado"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("A"))
                     .WhereOR(New AccesoDatos.TField("A", "Articulo_Visibilidad"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("CB"))
                     .WhereOR(New AccesoDatos.TField("A", "Articulo_Visibilidad"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue("BU"))
@@ -135,7 +135,7 @@ Partial Public Class TEcoArticulo
                     .Selected(New AccesoDatos.TField("tmp", "EsPadre"))
                     .From(New AccesoDatos.TFrom(TQuery, "tmp"))
                     .Where(New AccesoDatos.TField("id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
-                    .OrdenBy(New AccesoDatos.TField("tmp", "Articulo_Nombre"), AccesoDatos.TipoOrden.Asc)
+                    .OrdenBy(New AccesoDatos.TField("tmp", "Articulo_Nombre"), AccesoDatos.TipoOrden.Ascendente)
                 End With
 
                 If TQueryPadre.Open Then
@@ -196,7 +196,7 @@ Partial Public Class TEcoArticulo
                 .From(tjoinArtSur)
                 .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pEmpresaId))
                 .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pSucursalId))
-                .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Contenido, New AccesoDatos.TConjunto(pArticulos))
+                .Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(pArticulos))
 
             End With
 

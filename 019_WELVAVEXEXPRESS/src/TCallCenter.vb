@@ -178,9 +178,9 @@ Public Class TCallCenter
             If pTipoFiltro = 0 Then
                 Sql.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(pId))
             ElseIf pTipoFiltro = 1 Then
-                Sql.Where(New TField("A", "CC_Nombre"), OperadoresFiltros.LIKE_, New TConjunto(pNombre))
+                Sql.Where(New TField("A", "CC_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pNombre))
             End If
-            Sql.OrdenBy(New TField("A", "CC_Nombre"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "CC_Nombre"), TipoOrden.Ascendente)
             If Sql.Open() Then
                 ' An empty result still returns True. Callers detect "no rows" through _Eof,
                 ' not through the return value.
@@ -276,8 +276,8 @@ Public Class TCallCenter
             sqlEmail.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             sqlEmail.From(New TFrom("EsquemaEmail", "A", True))
             sqlEmail.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Email.LOCALIZACION_CLIENTE))
-            sqlEmail.OrdenBy("A", "Email_Seccion", TipoOrden.ASC)
-            sqlEmail.OrdenBy("A", "Email_Posicion", TipoOrden.ASC)
+            sqlEmail.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            sqlEmail.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
             If Not sqlEmail.Open() Then
                 Throw New Exception(sqlEmail.MSG_Error)
             Else

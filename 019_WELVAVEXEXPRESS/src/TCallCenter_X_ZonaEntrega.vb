@@ -60,9 +60,9 @@ Public Class TCallCenter_X_ZonaEntrega
             Dim oUpdate As New TUpdate(_Transaccion.Conexion)
             oUpdate.Table = "Exp_CallCenter_X_ZonaEntrega"
             ' The row is matched by all three key columns.
-            oUpdate.Where(New TField("Emp_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_id))
-            oUpdate.Where(New TField("CC_id"), OperadoresFiltros.oIgual, New TValue(_Cols.CC_id))
-            oUpdate.Where(New TField("Zona_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Zona_id))
+            oUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            oUpdate.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+            oUpdate.Where(New TField("Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
 
             If oUpdate.Execute Then
                 Return True
@@ -80,9 +80,9 @@ Public Class TCallCenter_X_ZonaEntrega
         Try
             Dim oDelete As New TDelete(_Transaccion.Conexion)
             oDelete.Table = "Exp_CallCenter_X_ZonaEntrega"
-            oDelete.Where(New TField("Emp_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_id))
-            oDelete.Where(New TField("CC_id"), OperadoresFiltros.oIgual, New TValue(_Cols.CC_id))
-            oDelete.Where(New TField("Zona_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Zona_id))
+            oDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            oDelete.Where(New TField("CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+            oDelete.Where(New TField("Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
 
             If oDelete.Execute Then
                 Return True
@@ -109,9 +109,9 @@ Public Class TCallCenter_X_ZonaEntrega
             oSelect.Selected(New TField("A", "CC_id"))
             oSelect.Selected(New TField("A", "Zona_id"))
             oSelect.From(New TFrom("Exp_CallCenter_X_ZonaEntrega", "A"))
-            oSelect.Where(New TField("A", "Emp_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_id))
-            oSelect.Where(New TField("A", "CC_id"), OperadoresFiltros.oIgual, New TValue(_Cols.CC_id))
-            oSelect.Where(New TField("A", "Zona_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Zona_id))
+            oSelect.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            oSelect.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+            oSelect.Where(New TField("A", "Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
             If oSelect.Open Then
                 ' Record_Load reads row 0, so it may only run once at least one row has come
                 ' back.
@@ -148,9 +148,9 @@ Public Class TCallCenter_X_ZonaEntrega
             oSelect.Selected(New TField("A", "CC_id"))
             oSelect.Selected(New TField("A", "Zona_id"))
             oSelect.From(New TFrom("Exp_CallCenter_X_ZonaEntrega", "A", True))
-            oSelect.Where(New TField("A", "Emp_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_id))
-            oSelect.Where(New TField("A", "CC_id"), OperadoresFiltros.oIgual, New TValue(_Cols.CC_id))
-            oSelect.Where(New TField("A", "Zona_id"), OperadoresFiltros.oIgual, New TValue(_Cols.Zona_id))
+            oSelect.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            oSelect.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_id))
+            oSelect.Where(New TField("A", "Zona_id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_id))
             If oSelect.Open Then
                 _Eof = (oSelect.RowCount <= 0)
                 Me.Clear()

@@ -74,8 +74,8 @@ Public Class TColor
             oSQL.Table = "Exp_Color"
             oSQL.SetValue("Color_Nombre", New TValue(_Cols.Nombre))
             oSQL.SetValue("Color_Fec_Actualizacion", New TValue(Now))
-            oSQL.Where(New TField("Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-            oSQL.Where(New TField("Color_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Color_Id))
+            oSQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oSQL.Where(New TField("Color_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Color_Id))
 
             If oSQL.Execute Then
                 Return True
@@ -99,8 +99,8 @@ Public Class TColor
             Dim loSelect As New TQuery(_Transaccion.Conexion)
             loSelect.Selected(New TValue(1))
             loSelect.From(New TFrom("Exp_Ubicacion", "A", True))
-            loSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-            loSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Color_Id))
+            loSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            loSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Color_Id))
             If loSelect.Open Then
                 If loSelect.RowCount > 0 Then
                     ' The Catch below handles this exception. The caller therefore gets False
@@ -112,8 +112,8 @@ Public Class TColor
 
                 Dim oSQL As New TDelete(_Transaccion.Conexion)
                 oSQL.Table = "Exp_Color"
-                oSQL.Where(New TField("Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-                oSQL.Where(New TField("Color_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Color_Id))
+                oSQL.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                oSQL.Where(New TField("Color_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Color_Id))
 
                 If oSQL.Execute Then
                     Return True
@@ -146,8 +146,8 @@ Public Class TColor
             oSelect.Selected(New TField("A", "Color_Nombre"))
             oSelect.Selected(New TField("A", "Color_Fec_Actualizacion"))
             oSelect.From(New TFrom("Exp_Color", "A"))
-            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
-            oSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Color_Id))
+            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Color_Id))
             If oSelect.Open Then
                 If oSelect.RowCount > 0 Then
                     _Eof = False
@@ -185,7 +185,7 @@ Public Class TColor
             oSelect.Selected(New TField("A", "Color_Nombre"))
             oSelect.Selected(New TField("A", "Color_Fec_Actualizacion"))
             oSelect.From(New TFrom("Exp_Color", "A", True))
-            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
+            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
             If oSelect.Open Then
                 _Eof = (oSelect.RowCount <= 0)
@@ -217,17 +217,17 @@ Public Class TColor
             oSelect.Selected(New TField("A", "Color_Nombre", "Nombre"))
 
             oSelect.From(New TFrom("Exp_Color", "A", True))
-            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(pEmpresa))
+            oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
 
             If pTipoFiltro = 0 Then
-                oSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.oIgual, New TValue(pId))
+                oSelect.Where(New TField("A", "Color_Id"), OperadoresFiltros.Igual, New TValue(pId))
             ElseIf pTipoFiltro = 1 Then
-                oSelect.Where(New TField("A", "Color_Nombre  "), OperadoresFiltros.oIn, New TConjunto(pNombre))
+                oSelect.Where(New TField("A", "Color_Nombre  "), OperadoresFiltros.En, New TConjunto(pNombre))
             End If
 
                 ' Sorting by Color_Id keeps the list in numbering order, which is also the
                 ' order of creation, since new ids always exceed the current maximum.
-                oSelect.OrdenBy(New TField("A", "Color_Id"), TipoOrden.oAscendente)
+                oSelect.OrdenBy(New TField("A", "Color_Id"), TipoOrden.Ascendente)
 
 
                 If oSelect.Open Then
@@ -267,7 +267,7 @@ Public Class TColor
         Dim oSelect As New TQuery(_Transaccion.Conexion)
         oSelect.Selected(New TMax(New TField("A", "Color_id"), "Maximo"))
         oSelect.From(New TFrom("Exp_Color", "A", True))
-        oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.oIgual, New TValue(_Cols.Emp_Id))
+        oSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If oSelect.Open Then
             ' MAX over a company with no colors yields DBNull, so its first color gets 1.
             If IsDBNull(oSelect.Data.Rows(0)("Maximo")) Then

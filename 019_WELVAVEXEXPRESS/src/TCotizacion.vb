@@ -462,7 +462,7 @@ Public Class TCotizacion
 
                     ' Computes (AxPA_Costo - AxPA_Impuesto_Especifico) / 100 in SQL. A cost of 250
                     ' with a specific tax of 50 gives 2.
-                    Dim fAxP_Costo_sin_IESPyS_sin_IVA = New TExpOperation(New TExpOperation(New TField("AxPA_Costo"), OperacionExp.Resta, New TField("AxPA_Impuesto_Especifico")), OperacionExp.Division, New TValue(100))
+                    Dim fAxP_Costo_sin_IESPyS_sin_IVA = New TExpOperation(New TExpOperation(New TField("AxPA_Costo"), OperacionExp.Resta, New TField("AxPA_Impuesto_Especifico")), OperacionExp.Div, New TValue(100))
 
                     '_Costo
                     Dim fAxP_Monto_Estiba = New TExpOperation(New TField("AxPA_Monto_Estiba"), OperacionExp.Suma, fAxP_Costo_sin_IESPyS_sin_IVA, "Detalle_Cotizacion_Direccion")
@@ -627,7 +627,7 @@ Public Class TCotizacion
             SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
             ' Only sections above 3 are used here. ConstruirHTML3 reads every section but renders
             ' only 1, 2 and 3, so each builder covers its own range.
-            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Mayor_Que, New TValue(3))
+            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Mayor, New TValue(3))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
 
@@ -879,7 +879,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
             SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(4))
-            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Diferente, New TValue(4))
+            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Diferente, New TValue(4))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
 
@@ -1018,7 +1018,7 @@ Public Class TCotizacion
             SQL.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             SQL.From(New TFrom("EsquemaEmail", "A"))
             SQL.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(WELVAVEX.Comunicacion.TTipo_Email.PEDIDO_COTIZACION))
-            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Diferente, New TValue(4))
+            SQL.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Diferente, New TValue(4))
             SQL.OrdenBy("A", "Email_Seccion")
             SQL.OrdenBy("A", "Email_Posicion")
 

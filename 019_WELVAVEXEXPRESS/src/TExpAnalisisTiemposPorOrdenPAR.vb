@@ -309,9 +309,9 @@ Public Class TExpAnalisisTiemposPorOrdenPAR
 
             ' Parameters are positional: Emp_Id, CC_id, Orden_Id. Their order must match the
             ' procedure's parameter list.
-            SP.Param(New TValue(Col.Emp_Id), TTipoParamSP.SoloEntrada)
-            SP.Param(New TValue(Col.CC_id), TTipoParamSP.SoloEntrada)
-            SP.Param(New TValue(Col.Orden_Id), TTipoParamSP.SoloEntrada)
+            SP.Param(New TValue(Col.Emp_Id), TTipoParamSP.Input)
+            SP.Param(New TValue(Col.CC_id), TTipoParamSP.Input)
+            SP.Param(New TValue(Col.Orden_Id), TTipoParamSP.Input)
 
             If SP.Execute Then
                 Return True

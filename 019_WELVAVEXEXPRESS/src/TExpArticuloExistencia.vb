@@ -67,9 +67,9 @@ Public Class TExpArticuloExistencia
 
             ' The inner join drops warehouse rows with no matching Articulo row.
             ' Limite_Cantidad comes from that table.
-            Dim Art As TJoin = New TJoin(TTipoJoin.InnerJoin, "Articulo", "B", True)
-            Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+            Dim Art As TJoin = New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
+            Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim query As New TQuery(_Transaccion.Conexion)
 
@@ -84,10 +84,10 @@ Public Class TExpArticuloExistencia
             query.From(New TFrom("Articulo_X_Bodega", "A", True))
             query.From(Art)
 
-            query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bodega_Id))
-            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Articulo_Id))
+            query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
             If query.Open Then
                 If query.RowCount > 0 Then
@@ -161,9 +161,9 @@ Public Class TExpArticuloExistencia
                 Throw New Exception("No se ha definido la bodega de facturación")
             End If
 
-            Dim Art As TJoin = New TJoin(TTipoJoin.InnerJoin, "Articulo", "B", True)
-            Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
+            Dim Art As TJoin = New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
+            Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Art.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim query As New TQuery(_Transaccion.Conexion)
 
@@ -178,10 +178,10 @@ Public Class TExpArticuloExistencia
             query.From(New TFrom("Articulo_X_Bodega", "A", True))
             query.From(Art)
 
-            query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bodega_Id))
-            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Dentro, New TConjunto(pArticulos))
+            query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+            query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
 
             If query.Open Then
                 If query.Data.Rows.Count > 0 Then
@@ -227,10 +227,10 @@ Public Class TExpArticuloExistencia
         ' SUM over no rows yields NULL, so IsNull turns "nothing pending" into 0.
         query.Selected(New TIsNull(New TSum(New TField("A", "Cola_Cantidad")), New TValue(0), "Cantidad"))
         query.From(New TFrom("Inv_Cola_Comprometido", "A", True))
-        query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-        query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_Id))
-        query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(pBodega_Id))
-        query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+        query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+        query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+        query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Id))
+        query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
         If query.Open Then
             If query.RowCount > 0 Then
@@ -251,10 +251,10 @@ Public Class TExpArticuloExistencia
         Dim query As New TQuery(_Transaccion.Conexion)
         query.Selected(New TIsNull(New TSum(New TField("A", "Cola_Cantidad")), New TValue(0), "Cantidad"))
         query.From(New TFrom("Inv_Cola_Existencias", "A", True))
-        query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(pEmp_Id))
-        query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(pSuc_Id))
-        query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(pBodega_Id))
-        query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+        query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+        query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+        query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Id))
+        query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
         If query.Open Then
             If query.RowCount > 0 Then

@@ -61,7 +61,7 @@ Public Class TExpEstatus
             Tbl.Selected(New TField("A", "Estatus_Id", "Id"))
             Tbl.Selected(New TField("A", "Estatus_Nombre", "Nombre"))
             Tbl.From(New TFrom("Exp_Estatus", "A", True))
-            Tbl.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgualQue, New TValue(Param.Empresa))
+            Tbl.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             Tbl.OrdenBy(New TField("A", "Estatus_Nombre"), TipoOrden.Ascendente)
 

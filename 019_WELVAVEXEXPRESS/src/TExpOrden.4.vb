@@ -13,15 +13,15 @@ Partial Public Class TExpOrden
     ''' 1, gets no row at all.
     ''' </summary>
     Protected Function Determina_Impuestos_Servicio(ByVal pEmp_Id As Integer, pCC_Id As Integer) As DataTable
-        Dim Join As New TJoin(TTipoJoin.JOIN, "PV_Servicio", "B", True)
+        Dim Join As New TJoin(TTipoJoin.Inner, "PV_Servicio", "B", True)
         Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id")) ' Asocia las tablas por emp_id--------------
         Join.Where(New TField("B", "Servicio_Id"), OperadoresFiltros.Igual, New TField("A", "Servicio_Id")) ' Asocia las tablas por servicio--------------
 
-        Dim Join1 As New TJoin(TTipoJoin.JOIN, "PV_Servicio_Impuesto", "C", True)
+        Dim Join1 As New TJoin(TTipoJoin.Inner, "PV_Servicio_Impuesto", "C", True)
         Join1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id")) ' Asocia los impuestos aplicables 
         Join1.Where(New TField("C", "Servicio_Id"), OperadoresFiltros.Igual, New TField("B", "Servicio_Id")) ' Asocia los impuestos aplicables  
 
-        Dim Join2 As New TJoin(TTipoJoin.JOIN, "Impuesto", "D", True)
+        Dim Join2 As New TJoin(TTipoJoin.Inner, "Impuesto", "D", True)
         Join2.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id")) ' Asocia las tablas por emp_id--------------
         Join2.Where(New TField("D", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("C", "Impuesto_Id")) ' Asocia los impuestos aplicables 
         Join2.Where(New TField("D", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))

@@ -227,13 +227,13 @@ Partial Public Class TExpOrden
             Dim Sp As New TStoreProcedure(_Transaccion.Conexion)
             Sp.ResultData = True
             Sp.SpName = "Exp_Distribucion_Pedido_Sucursales"
-            Sp.Param(New TValue(pEmpresa_Id), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pSuc_Id), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pNumeroOrden), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pCallCenter_Id), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pZona_Id), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pCadena_Id), TTipoParamSP.IN_VALUE)
-            Sp.Param(New TValue(pSuc_Factura_Id), TTipoParamSP.IN_VALUE)
+            Sp.Param(New TValue(pEmpresa_Id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pSuc_Id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pNumeroOrden), TTipoParamSP.Input)
+            Sp.Param(New TValue(pCallCenter_Id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pZona_Id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pCadena_Id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pSuc_Factura_Id), TTipoParamSP.Input)
 
             If Not Sp.Execute Then
                 Throw New Exception(Sp.MSG_Error)
@@ -256,7 +256,7 @@ Partial Public Class TExpOrden
                                                           pCallCenter_Id As Integer,
                                                           pZona_Id As Integer) As DataTable
         Try
-            Dim Join As New TJoin(TTipoJoin.RIGHT_OUTER_JOIN, "Sucursal", "B", True)
+            Dim Join As New TJoin(TTipoJoin.Right, "Sucursal", "B", True)
 
             Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             Join.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
@@ -295,7 +295,7 @@ Partial Public Class TExpOrden
                                                  pCallCenter_Id As Integer,
                                                  pCadena_Id As Integer) As Integer
         Try
-            Dim Join As New TJoin(TTipoJoin.RIGHT_OUTER_JOIN, "Sucursal", "B", True)
+            Dim Join As New TJoin(TTipoJoin.Right, "Sucursal", "B", True)
 
             Join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             Join.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))

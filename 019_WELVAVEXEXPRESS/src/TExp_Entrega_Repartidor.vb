@@ -38,7 +38,7 @@ Public Class TExp_Entrega_Repartidor
             _updt.Table = "Exp_Entrega_Repartidor"
             _updt.SetValue("Entrega_Estado", New TValue(_Cols.Entrega_Estado))
             _updt.SetValue("Entrega_Fec_Actualizacion", New TValue(_Cols.Entrega_Fec_Actualizacion))
-            _updt.Where(New TField("Entrega_Consecutivo"), OperadoresFiltros._Igual, New TValue(_Cols.Entrega_Consecutivo))
+            _updt.Where(New TField("Entrega_Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.Entrega_Consecutivo))
             If _updt.Execute() Then
                 Return True
             Else
@@ -76,10 +76,10 @@ Public Class TExp_Entrega_Repartidor
 
             _Query.From(New TFrom("Exp_Entrega_Repartidor", "A", True))
 
-            _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            _Query.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Repartidor_Id))
-            _Query.Where(New TField("A", "CC_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CC_Id))
-            _Query.Where(New TField("A", "Entrega_Estado"), OperadoresFiltros._Igual, New TValue("RU"))
+            _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Query.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Repartidor_Id))
+            _Query.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            _Query.Where(New TField("A", "Entrega_Estado"), OperadoresFiltros.Igual, New TValue("RU"))
 
             If _Query.Open Then
                 If _Query.RowCount > 0 Then

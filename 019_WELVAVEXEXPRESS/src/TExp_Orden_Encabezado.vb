@@ -31,16 +31,16 @@ Public Class TExp_Orden_Encabezado
     Public Overrides Function ListKey() As Boolean
         Try
             Dim Q As New TQuery(_Transaccion.Conexion)
-            Dim J0 As New TJoin(TTipoJoin.JLeft, "Sucursal", "S", True)
-            J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("S", "Emp_Id"))
-            J0.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.fiIgual, New TField("S", "Suc_Id"))
-            Dim J1 As New TJoin(TTipoJoin.JLeft, "Exp_Repartidor", "R", True)
-            J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("R", "Emp_Id"))
-            J1.Where(New TField("A", "CC_Id"), OperadoresFiltros.fiIgual, New TField("R", "CC_Id"))
-            J1.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros.fiIgual, New TField("R", "Repartidor_Id"))
-            Dim J2 As New TJoin(TTipoJoin.JLeft, "Exp_Estatus", "ES", True)
-            J2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("ES", "Emp_Id"))
-            J2.Where(New TField("A", "Estatus_id"), OperadoresFiltros.fiIgual, New TField("ES", "Estatus_id"))
+            Dim J0 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+            J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            J0.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+            Dim J1 As New TJoin(TTipoJoin.Left, "Exp_Repartidor", "R", True)
+            J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("R", "Emp_Id"))
+            J1.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("R", "CC_Id"))
+            J1.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros.Igual, New TField("R", "Repartidor_Id"))
+            Dim J2 As New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
+            J2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
+            J2.Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
             With Q
                 .Selected(New TField("A", "*"))
                 .Selected(New TIsNull(New TField("S", "Suc_Nombre"), New TValue("ND"), "Suc_NombreFact"))
@@ -50,9 +50,9 @@ Public Class TExp_Orden_Encabezado
                 .From(J0)
                 .From(J1)
                 .From(J2)
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "CC_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.CC_Id))
-                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Orden_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
                 If .Open Then
                     If .RowCount > 0 Then
                         _Eof = False

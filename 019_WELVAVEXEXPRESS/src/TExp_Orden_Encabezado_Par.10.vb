@@ -17,48 +17,48 @@ Partial Public Class TExp_Orden_Encabezado_Par
         Dim articulo_img As TJoin
         Dim zona As TJoin
         Try
-            suborden = New TJoin(TTipoJoin.Left_Join, "Exp_Suborden_Encabezado_Par", "E", True)
+            suborden = New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "E", True)
             suborden.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             suborden.Where(New TField("OE", "CC_ID"), OperadoresFiltros.Igual, New TField("E", "CC_ID"))
             suborden.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("E", "Orden_Id"))
-            join_categorias = New TJoin(TTipoJoin.Left_Join, "Categoria_Articulo", "CA", True)
+            join_categorias = New TJoin(TTipoJoin.Left, "Categoria_Articulo", "CA", True)
             join_categorias.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("CA", "Emp_Id"))
             join_categorias.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("CA", "Categoria_Id"))
 
-            detalle = New TJoin(TTipoJoin.Left_Join, "Exp_Suborden_Detalle_Par", "D", True)
+            detalle = New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "D", True)
             detalle.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             detalle.Where(New TField("E", "CC_ID"), OperadoresFiltros.Igual, New TField("D", "CC_ID"))
             detalle.Where(New TField("E", "Orden_Id"), OperadoresFiltros.Igual, New TField("D", "Orden_Id"))
             detalle.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
-            sucursal = New TJoin(TTipoJoin.Left_Join, "Sucursal", "S", True)
+            sucursal = New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             sucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-            articulo = New TJoin(TTipoJoin.Left_Join, "Articulo", "A", True)
+            articulo = New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             articulo.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             articulo.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' From here on the joins are inner joins, so an article with no stock row in that
             ' warehouse, no inventory movement, no main image or an order with no zone is left out
             ' of the list.
-            artXBod = New TJoin(TTipoJoin.Inner_Join, "Articulo_X_Bodega", "AxB", True)
+            artXBod = New TJoin(TTipoJoin.Inner, "Articulo_X_Bodega", "AxB", True)
             artXBod.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             artXBod.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
             artXBod.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            mov_inv = New TJoin(TTipoJoin.Inner_Join, "Mov_Inventario_Encabezado", "M", True)
+            mov_inv = New TJoin(TTipoJoin.Inner, "Mov_Inventario_Encabezado", "M", True)
             mov_inv.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             mov_inv.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("M", "Suc_Id"))
             mov_inv.Where(New TField("E", "Suborden_Mov_Bodega"), OperadoresFiltros.Igual, New TField("M", "Bodega_Id"))
             mov_inv.Where(New TField("E", "Suborden_Mov_Id"), OperadoresFiltros.Igual, New TField("M", "Mov_Id"))
 
-            articulo_img = New TJoin(TTipoJoin.Inner_Join, "Articulo_Imagenes", "AI", True)
+            articulo_img = New TJoin(TTipoJoin.Inner, "Articulo_Imagenes", "AI", True)
             articulo_img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             articulo_img.Where(New TField("AI", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_id"))
             articulo_img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
-            zona = New TJoin(TTipoJoin.Inner_Join, "Exp_Zona", "Z", True)
+            zona = New TJoin(TTipoJoin.Inner, "Exp_Zona", "Z", True)
             zona.Where(New TField("Z", "Emp_Id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
             zona.Where(New TField("Z", "CC_id"), OperadoresFiltros.Igual, New TField("OE", "CC_id"))
             zona.Where(New TField("Z", "Zona_id"), OperadoresFiltros.Igual, New TField("OE", "Zona_Id"))
@@ -168,12 +168,12 @@ Partial Public Class TExp_Orden_Encabezado_Par
     Public Function Picking_Orden_Esta_Auditada(ByVal ordenId As Integer, ByVal empresaId As Integer, ByVal callCenterId As Integer) As Boolean
         Dim _IsAuditada As Boolean = False
         Try
-            Dim suborden As New TJoin(TTipoJoin.Left_Join, "Exp_Suborden_Encabezado_Par", "SO", True)
+            Dim suborden As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "SO", True)
             suborden.Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("SO", "Emp_Id"))
             suborden.Where(New TField("O", "CC_ID"), OperadoresFiltros.Igual, New TField("SO", "CC_ID"))
             suborden.Where(New TField("O", "Orden_Id"), OperadoresFiltros.Igual, New TField("SO", "Orden_Id"))
 
-            Dim Detalle As New TJoin(TTipoJoin.Left_Join, "Exp_Suborden_Detalle_Par", "D", True)
+            Dim Detalle As New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "D", True)
             Detalle.Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Detalle.Where(New TField("SO", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
             Detalle.Where(New TField("O", "Orden_Id"), OperadoresFiltros.Igual, New TField("D", "Orden_Id"))
@@ -226,7 +226,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             ' A left join does not remove movements without a matching suborder. It can only
             ' repeat rows, and that does not change the result because only the row count is
             ' checked.
-            Dim t_suborden As New TJoin(TTipoJoin.Left_Join, "Exp_Suborden_Encabezado_Par", "SO", True)
+            Dim t_suborden As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "SO", True)
             t_suborden.Where(New TField("I", "Mov_Id"), OperadoresFiltros.Igual, New TField("SO", "Suborden_Mov_Id"))
             t_suborden.Where(New TField("I", "Bodega_Id"), OperadoresFiltros.Igual, New TField("SO", "Suborden_Mov_Bodega"))
             t_suborden.Where(New TField("I", "Suc_Id"), OperadoresFiltros.Igual, New TField("SO", "Suc_Id"))

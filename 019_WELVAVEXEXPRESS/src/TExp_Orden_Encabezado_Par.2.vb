@@ -18,36 +18,36 @@ Partial Public Class TExp_Orden_Encabezado_Par
             Dim Q As New TQuery(_Transaccion.Conexion)
             ' This is a left join, so an order whose billing branch is missing still loads. Its
             ' name falls back to "ND" below.
-            Dim J0 As New TJoin(TTipoJoin.JLeft, "Sucursal", "S", True)
-            J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("S", "Emp_Id"))
-            J0.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.fiIgual, New TField("S", "Suc_Id"))
+            Dim J0 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+            J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            J0.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' This is a left join, so an order with no courier still loads, labelled "Sin Asignar
             ' Repartidor".
-            Dim J1 As New TJoin(TTipoJoin.JLeft, "Exp_Repartidor", "R", True)
-            J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("R", "Emp_Id"))
-            J1.Where(New TField("A", "CC_Id"), OperadoresFiltros.fiIgual, New TField("R", "CC_Id"))
-            J1.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros.fiIgual, New TField("R", "Repartidor_Id"))
+            Dim J1 As New TJoin(TTipoJoin.Left, "Exp_Repartidor", "R", True)
+            J1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("R", "Emp_Id"))
+            J1.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("R", "CC_Id"))
+            J1.Where(New TField("A", "Repartidor_Id"), OperadoresFiltros.Igual, New TField("R", "Repartidor_Id"))
 
             ' This is an inner join. An order whose status has no Exp_Estatus row for the company
             ' is not returned.
-            Dim J2 As New TJoin(TTipoJoin.JInner, "Exp_Estatus", "ES", True)
-            J2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("ES", "Emp_Id"))
-            J2.Where(New TField("A", "Estatus_id"), OperadoresFiltros.fiIgual, New TField("ES", "Estatus_id"))
+            Dim J2 As New TJoin(TTipoJoin.Inner, "Exp_Estatus", "ES", True)
+            J2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
+            J2.Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
 
             ' This is an inner join. An order without a matching analysis row for its billing
             ' branch, cost centre and id returns no data, which ends in "No hay datos".
-            Dim J3 As New TJoin(TTipoJoin.JInner, "Exp_Analisis_Tiempos_Por_Orden_PAR", "AT", True)
-            J3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("AT", "Emp_Id"))
-            J3.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.fiIgual, New TField("AT", "Suc_Id"))
-            J3.Where(New TField("A", "CC_Id"), OperadoresFiltros.fiIgual, New TField("AT", "CC_id"))
-            J3.Where(New TField("A", "Orden_Id"), OperadoresFiltros.fiIgual, New TField("AT", "Orden_Id"))
+            Dim J3 As New TJoin(TTipoJoin.Inner, "Exp_Analisis_Tiempos_Por_Orden_PAR", "AT", True)
+            J3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AT", "Emp_Id"))
+            J3.Where(New TField("A", "Orden_Suc_Factura"), OperadoresFiltros.Igual, New TField("AT", "Suc_Id"))
+            J3.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("AT", "CC_id"))
+            J3.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("AT", "Orden_Id"))
 
             ' This is a left join. Without a location row, the coordinates come back as 0.0 and
             ' not null.
-            Dim J4 As New TJoin(TTipoJoin.JLeft, "EXP_Ubicacion", "U", True)
-            J4.Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TField("U", "Emp_Id"))
-            J4.Where(New TField("A", "Ubicacion_Id"), OperadoresFiltros.fiIgual, New TField("U", "Ubicacion_Id"))
+            Dim J4 As New TJoin(TTipoJoin.Left, "EXP_Ubicacion", "U", True)
+            J4.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("U", "Emp_Id"))
+            J4.Where(New TField("A", "Ubicacion_Id"), OperadoresFiltros.Igual, New TField("U", "Ubicacion_Id"))
 
             Q.Selected(New TField("A", "Emp_Id"))
             Q.Selected(New TField("A", "CC_Id"))
@@ -148,13 +148,13 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
                 ' These key values are read before _Cols is reinitialized below, and the row then
                 ' supplies them again.
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "CC_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.CC_Id))
-                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.fiIgual, New TValue(_Cols.Orden_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
 
                 ' Limits the analysis join to its "Totales" row. Otherwise several analysis rows
                 ' per order could match, and only Rows(0) is read.
-                .Where(New TField("AT", "Estatus"), OperadoresFiltros.fiIgual, New TValue("Totales"))
+                .Where(New TField("AT", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
 
                 If .Open Then
 

@@ -167,12 +167,12 @@ Partial Public Class TExp_Orden_Encabezado_Par
             ' Both joins are LEFT, but the filter on C.Mov_Estado drops every row without a
             ' matching movement. So only orders with at least one sub-order movement in RE or AP
             ' come back. An order with two such sub-orders yields two rows for the same order.
-            Dim oJoin As New TJoin(TTipoJoin.JOIN_LEFT, "Exp_Suborden_Encabezado_Par", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "B", True)
             oJoin.Where(New TField("A", "Emp_Id"), , New TField("B", "Emp_Id"))
             oJoin.Where(New TField("A", "CC_ID"), , New TField("B", "CC_ID"))
             oJoin.Where(New TField("A", "Orden_Id"), , New TField("B", "Orden_Id"))
 
-            Dim oJoin2 As New TJoin(TTipoJoin.JOIN_LEFT, "Mov_Inventario_Encabezado", "C", True)
+            Dim oJoin2 As New TJoin(TTipoJoin.Left, "Mov_Inventario_Encabezado", "C", True)
             oJoin2.Where(New TField("B", "Emp_Id"), , New TField("C", "Emp_Id"))
             oJoin2.Where(New TField("B", "Suc_Id"), , New TField("C", "Suc_Id"))
             oJoin2.Where(New TField("B", "Suborden_Mov_Bodega"), , New TField("C", "Bodega_Id"))
@@ -196,7 +196,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                 .Where(New TField("A", "CC_ID"), , New TValue(pCallCenter))
                 .Where(New TField("A", "Orden_ID"), , New TValue(pOrden_Id))
                 ' debe estar recien aplicado
-                .Where(New TField("C", "Mov_Estado"), OperadoresFiltros.oprIN, New TConjunto(vConjunto))
+                .Where(New TField("C", "Mov_Estado"), OperadoresFiltros.En, New TConjunto(vConjunto))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -246,12 +246,12 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
             Dim vConjunto As String = "'RE','AP'"
 
-            Dim oJoin As New TJoin(TTipoJoin.JOIN_LEFT, "Exp_Suborden_Encabezado_Par", "B", True)
+            Dim oJoin As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "B", True)
             oJoin.Where(New TField("A", "Emp_Id"), , New TField("B", "Emp_Id"))
             oJoin.Where(New TField("A", "CC_ID"), , New TField("B", "CC_ID"))
             oJoin.Where(New TField("A", "Orden_Id"), , New TField("B", "Orden_Id"))
 
-            Dim oJoin2 As New TJoin(TTipoJoin.JOIN_LEFT, "Mov_Inventario_Encabezado", "C", True)
+            Dim oJoin2 As New TJoin(TTipoJoin.Left, "Mov_Inventario_Encabezado", "C", True)
             oJoin2.Where(New TField("B", "Emp_Id"), , New TField("C", "Emp_Id"))
             oJoin2.Where(New TField("B", "Suc_Id"), , New TField("C", "Suc_Id"))
             oJoin2.Where(New TField("B", "Suborden_Mov_Bodega"), , New TField("C", "Bodega_Id"))
@@ -275,7 +275,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                 .Where(New TField("A", "CC_ID"), , New TValue(pCallCenter))
                 .Where(New TField("A", "Orden_ID"), , New TValue(pOrden_Id))
                 ' debe estar recien aplicado
-                .Where(New TField("C", "Mov_Estado"), OperadoresFiltros.oprIN, New TConjunto(vConjunto))
+                .Where(New TField("C", "Mov_Estado"), OperadoresFiltros.En, New TConjunto(vConjunto))
                 ' The branch filter applies to the sub-order (B.Suc_Id), not to the billing branch
                 ' of the header.
                 .Where(New TField("B", "Suc_Id"), , New TValue(pSucursal))

@@ -191,7 +191,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                                              ByVal pOrden_Id As Long) As DataTable
         Try
             Dim lJoin As WELVAVEX.AccesoDatos.TJoin
-            lJoin = New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Join, "Exp_Ubicacion", "U", True)
+            lJoin = New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Exp_Ubicacion", "U", True)
             lJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.igual, New AccesoDatos.TField("U", "Emp_Id"))
             lJoin.Where(New WELVAVEX.AccesoDatos.TField("A", "Ubicacion_Id"), AccesoDatos.OperadoresFiltros.igual, New AccesoDatos.TField("U", "Ubicacion_Id"))
 

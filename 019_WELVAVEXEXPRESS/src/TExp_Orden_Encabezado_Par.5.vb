@@ -25,7 +25,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
             ' Left outer join, so an order keeps its row even without a matching location. The
             ' location columns then come back null.
-            Dim nJoinUbi As New TJoin(TTipoJoin.LeftOuter, "EXP_Ubicacion", "U", True)
+            Dim nJoinUbi As New TJoin(TTipoJoin.Left, "EXP_Ubicacion", "U", True)
             nJoinUbi.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("U", "Emp_Id"))
             nJoinUbi.Where(New TField("A", "Ubicacion_Id"), OperadoresFiltros.Igual, New TField("U", "Ubicacion_Id"))
 
@@ -145,9 +145,9 @@ Partial Public Class TExp_Orden_Encabezado_Par
                 If pFecha.Date.ToString("yyyy/MM/dd") > Now.Date.ToString("yyyy/MM/dd") Then
                     ' The activation date is turned into yyyyMMdd text on the query side, so the
                     ' comparison is text against text with a time-of-day part ignored.
-                    nQry.Where(New TDateTOString(New TField("A", "Orden_Fec_Activar"), FormatoFechas.AnoMesDia, ""), OperadoresFiltros.Igual, New TValue(pFecha.ToString("yyyyMMdd")))
+                    nQry.Where(New TDateTOString(New TField("A", "Orden_Fec_Activar"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(pFecha.ToString("yyyyMMdd")))
                 Else
-                    nQry.Where(New TDateTOString(New TField("A", "Orden_Fec_Activar"), FormatoFechas.AnoMesDia, ""), OperadoresFiltros.Menor, New TValue(pFecha.ToString("yyyyMMdd")))
+                    nQry.Where(New TDateTOString(New TField("A", "Orden_Fec_Activar"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Menor, New TValue(pFecha.ToString("yyyyMMdd")))
                 End If
                 ' pEstados_Orden is passed whole as the set of accepted sub-order statuses.
                 .Where(New TField("B", "Estatus_Id"), OperadoresFiltros.Parecido, New TConjunto(pEstados_Orden))

@@ -24,14 +24,14 @@ Partial Public Class TExp_Orden_Encabezado_Par
             Dim JoinImagenes As TJoin
             Dim JoinZona As TJoin
 
-            JoinSubordeEncabe = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Encabezado" & pSufijo, "E", True)
+            JoinSubordeEncabe = New TJoin(TTipoJoin.Full, "Exp_Suborden_Encabezado" & pSufijo, "E", True)
 
             JoinSubordeEncabe.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.igual, New TField("E", "Emp_Id"))
             JoinSubordeEncabe.Where(New TField("OE", "CC_ID"), OperadoresFiltros.igual, New TField("E", "CC_ID"))
             JoinSubordeEncabe.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.igual, New TField("E", "Orden_Id"))
 
 
-            JoinsubordenDeta = New TJoin(TTipoJoin.FullJoin, "Exp_Suborden_Detalle" & pSufijo, "D", True)
+            JoinsubordenDeta = New TJoin(TTipoJoin.Full, "Exp_Suborden_Detalle" & pSufijo, "D", True)
 
             JoinsubordenDeta.Where(New TField("E", "Emp_Id"), OperadoresFiltros.igual, New TField("D", "Emp_Id"))
             JoinsubordenDeta.Where(New TField("E", "CC_ID"), OperadoresFiltros.igual, New TField("D", "CC_ID"))
@@ -41,17 +41,17 @@ Partial Public Class TExp_Orden_Encabezado_Par
             JoinsubordenDeta.Where(New TField("E", "Suc_Id"), OperadoresFiltros.igual, New TField("D", "Suc_Id"))
 
             ' The branch is taken from the sub-order header (E), not from the order header.
-            JoinEmpresa = New TJoin(TTipoJoin.FullJoin, "Sucursal", "S", True)
+            JoinEmpresa = New TJoin(TTipoJoin.Full, "Sucursal", "S", True)
 
             JoinEmpresa.Where(New TField("E", "Emp_Id"), OperadoresFiltros.igual, New TField("S", "Emp_Id"))
             JoinEmpresa.Where(New TField("E", "Suc_Id"), OperadoresFiltros.igual, New TField("S", "Suc_Id"))
 
-            JoinArticulo = New TJoin(TTipoJoin.FullJoin, "Articulo", "A", True)
+            JoinArticulo = New TJoin(TTipoJoin.Full, "Articulo", "A", True)
 
             JoinArticulo.Where(New TField("D", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             JoinArticulo.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_Id"))
 
-            Joinmov = New TJoin(TTipoJoin.LeftJoin, "Mov_Inventario_Encabezado", "M", True)
+            Joinmov = New TJoin(TTipoJoin.Left, "Mov_Inventario_Encabezado", "M", True)
 
             Joinmov.Where(New TField("E", "Emp_Id"), OperadoresFiltros.igual, New TField("M", "Emp_Id"))
             Joinmov.Where(New TField("E", "Suc_Id"), OperadoresFiltros.igual, New TField("M", "Suc_Id"))
@@ -60,14 +60,14 @@ Partial Public Class TExp_Orden_Encabezado_Par
             Joinmov.Where(New TField("E", "Suborden_Mov_Bodega"), OperadoresFiltros.igual, New TField("M", "Bodega_Id"))
             Joinmov.Where(New TField("E", "Suborden_Mov_Id"), OperadoresFiltros.igual, New TField("M", "Mov_Id"))
 
-            JoinImagenes = New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "AI", True)
+            JoinImagenes = New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "AI", True)
             JoinImagenes.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.igual, New TField("D", "Emp_Id"))
             JoinImagenes.Where(New TField("AI", "Articulo_id"), OperadoresFiltros.igual, New TField("D", "Articulo_id"))
             ' Only the principal image is joined, so other images of the article do not multiply
             ' the rows.
             JoinImagenes.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.igual, New TValue(1))
 
-            JoinZona = New TJoin(TTipoJoin.LeftJoin, "Exp_Zona", "Z", True)
+            JoinZona = New TJoin(TTipoJoin.Left, "Exp_Zona", "Z", True)
             ' The zone is keyed on the order header's Zona_Id and is left-joined, so an order
             ' without a matching zone still appears.
             JoinZona.Where(New TField("Z", "Emp_Id"), OperadoresFiltros.igual, New TField("OE", "Emp_Id"))
@@ -131,11 +131,11 @@ Partial Public Class TExp_Orden_Encabezado_Par
             ord.Where(New TField("E", "Suc_ID"), OperadoresFiltros.diferente, New TValue(0))
             ' The IN set is built from the string form of _Cols.Orden_Id, so that value must
             ' already be in a form the set accepts.
-            ord.Where(New TField("E", "Orden_Id"), OperadoresFiltros._in, New TConjunto(CStr(_Cols.Orden_Id)))
+            ord.Where(New TField("E", "Orden_Id"), OperadoresFiltros.En, New TConjunto(CStr(_Cols.Orden_Id)))
 
             ' Rows are sorted by branch, then by article.
-            ord.OrdenBy("E", "Suc_Id", TipoOrden.ASC)
-            ord.OrdenBy("A", "Articulo_Id", TipoOrden.ASC)
+            ord.OrdenBy("E", "Suc_Id", TipoOrden.Ascendente)
+            ord.OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)
 
             If ord.Open Then
                 If ord.RowCount > 0 Then

@@ -14,30 +14,30 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
         Dim R As List(Of Object) = Nothing
         Try
 
-            Dim Jn_Suborden_Encabezado_Par As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Encabezado_Par", "E", True)
+            Dim Jn_Suborden_Encabezado_Par As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "E", True)
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "CC_ID"), OperadoresFiltros.Igual, New TField("E", "CC_ID"))
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("E", "Orden_Id"))
 
-            Dim Jn_Suborden_Detalle_Par As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Detalle_Par", "D", True)
+            Dim Jn_Suborden_Detalle_Par As New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "D", True)
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "CC_ID"), OperadoresFiltros.Igual, New TField("D", "CC_ID"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Orden_Id"), OperadoresFiltros.Igual, New TField("D", "Orden_Id"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
 
-            Dim Jn_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim Jn_Sucursal As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             Jn_Sucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             Jn_Sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-            Dim Jn_Articulo As New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim Jn_Articulo As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             Jn_Articulo.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Jn_Articulo.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
 
             ' This is an inner join, so only suborders whose warehouse and movement id match an
             ' inventory movement header are returned.
-            Dim Jn_Mov As New TJoin(TTipoJoin.InnerJoin, "Mov_Inventario_Encabezado", "M", True)
+            Dim Jn_Mov As New TJoin(TTipoJoin.Inner, "Mov_Inventario_Encabezado", "M", True)
             Jn_Mov.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             Jn_Mov.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("M", "Suc_Id"))
             Jn_Mov.Where(New TField("E", "Suborden_Mov_Bodega"), OperadoresFiltros.Igual, New TField("M", "Bodega_Id"))
@@ -45,14 +45,14 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
 
             ' This is an inner join on Imagen_Principal = 1, so a product with no main image row
             ' is dropped from the result.
-            Dim Art_img As New TJoin(TTipoJoin.InnerJoin, "Articulo_Imagenes", "AI", True)
+            Dim Art_img As New TJoin(TTipoJoin.Inner, "Articulo_Imagenes", "AI", True)
             Art_img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Art_img.Where(New TField("AI", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_id"))
             Art_img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
             ' Orders whose zone has no Exp_Zona row for the same company and cost center are
             ' excluded.
-            Dim ExpZonaJoin As New TJoin(TTipoJoin.InnerJoin, "Exp_Zona", "Z", True)
+            Dim ExpZonaJoin As New TJoin(TTipoJoin.Inner, "Exp_Zona", "Z", True)
             ExpZonaJoin.Where(New TField("Z", "Emp_Id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
             ExpZonaJoin.Where(New TField("Z", "CC_id"), OperadoresFiltros.Igual, New TField("OE", "CC_id"))
             ExpZonaJoin.Where(New TField("Z", "Zona_id"), OperadoresFiltros.Igual, New TField("OE", "Zona_Id"))
@@ -89,7 +89,7 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
             Q.Where(New TField("E", "Suc_ID"), OperadoresFiltros.Mayor, New TValue(0))
             ' ordenes is handed to TConjunto unchanged and must be in the form it accepts for the
             ' In list.
-            Q.Where(New TField("E", "Orden_Id"), OperadoresFiltros.In, New TConjunto(ordenes))
+            Q.Where(New TField("E", "Orden_Id"), OperadoresFiltros.En, New TConjunto(ordenes))
 
             ' Rows are sorted by branch, then by product id, although the product id is not
             ' selected.
@@ -152,39 +152,39 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
         Dim R As List(Of Object) = Nothing
         Try
 
-            Dim Jn_Suborden_Encabezado_Par As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Encabezado_Par", "E", True)
+            Dim Jn_Suborden_Encabezado_Par As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "E", True)
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "CC_ID"), OperadoresFiltros.Igual, New TField("E", "CC_ID"))
             Jn_Suborden_Encabezado_Par.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("E", "Orden_Id"))
 
-            Dim Jn_Suborden_Detalle_Par As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Detalle_Par", "D", True)
+            Dim Jn_Suborden_Detalle_Par As New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "D", True)
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "CC_ID"), OperadoresFiltros.Igual, New TField("D", "CC_ID"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Orden_Id"), OperadoresFiltros.Igual, New TField("D", "Orden_Id"))
             Jn_Suborden_Detalle_Par.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
 
-            Dim Jn_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim Jn_Sucursal As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             Jn_Sucursal.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             Jn_Sucursal.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-            Dim Jn_Articulo As New TJoin(TTipoJoin.LeftJoin, "Articulo", "A", True)
+            Dim Jn_Articulo As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             Jn_Articulo.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Jn_Articulo.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
 
-            Dim Jn_Mov As New TJoin(TTipoJoin.InnerJoin, "Mov_Inventario_Encabezado", "M", True)
+            Dim Jn_Mov As New TJoin(TTipoJoin.Inner, "Mov_Inventario_Encabezado", "M", True)
             Jn_Mov.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             Jn_Mov.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("M", "Suc_Id"))
             Jn_Mov.Where(New TField("E", "Suborden_Mov_Bodega"), OperadoresFiltros.Igual, New TField("M", "Bodega_Id"))
             Jn_Mov.Where(New TField("E", "Suborden_Mov_Id"), OperadoresFiltros.Igual, New TField("M", "Mov_Id"))
 
-            Dim Art_img As New TJoin(TTipoJoin.InnerJoin, "Articulo_Imagenes", "AI", True)
+            Dim Art_img As New TJoin(TTipoJoin.Inner, "Articulo_Imagenes", "AI", True)
             Art_img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             Art_img.Where(New TField("AI", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_id"))
             Art_img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
-            Dim ExpZonaJoin As New TJoin(TTipoJoin.InnerJoin, "Exp_Zona", "Z", True)
+            Dim ExpZonaJoin As New TJoin(TTipoJoin.Inner, "Exp_Zona", "Z", True)
             ExpZonaJoin.Where(New TField("Z", "Emp_Id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
             ExpZonaJoin.Where(New TField("Z", "CC_id"), OperadoresFiltros.Igual, New TField("OE", "CC_id"))
             ExpZonaJoin.Where(New TField("Z", "Zona_id"), OperadoresFiltros.Igual, New TField("OE", "Zona_Id"))
@@ -211,7 +211,7 @@ Partial Public Class TExp_Orden_Encabezado_Par : Inherits TManagerTable
             Q.Where(New TField("E", "Suc_ID"), OperadoresFiltros.Mayor, New TValue(0))
             ' The single order id is converted to a string so it can use the same In filter as the
             ' multi-order query.
-            Q.Where(New TField("E", "Orden_Id"), OperadoresFiltros.In, New TConjunto(CStr(_Cols.Orden_Id)))
+            Q.Where(New TField("E", "Orden_Id"), OperadoresFiltros.En, New TConjunto(CStr(_Cols.Orden_Id)))
 
             Q.OrdenBy("E", "Suc_Id", TipoOrden.Ascendente)
             Q.OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)

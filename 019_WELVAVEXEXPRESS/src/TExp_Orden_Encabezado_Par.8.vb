@@ -153,9 +153,9 @@ Partial Public Class TExp_Orden_Encabezado_Par
 
             ' A branch of 0 or less lists orders from every branch.
             If pSucursal > 0 Then mQy.Where(New TField("B", "Suc_ID"), OperadoresFiltros.igual, New TValue(pSucursal))
-            mQy.Where(New TField("B", "Estatus_Id"), OperadoresFiltros.PerteneceA, New TConjunto(pEstados_Orden))
+            mQy.Where(New TField("B", "Estatus_Id"), OperadoresFiltros.En, New TConjunto(pEstados_Orden))
             ' Oldest activation first, so callers see orders in the order they became active.
-            mQy.OrdenBy("A", "Orden_Fec_Activar", TipoOrden.asc)
+            mQy.OrdenBy("A", "Orden_Fec_Activar", TipoOrden.Ascendente)
 
             ' A failed Open is logged and leaves _Eof unchanged. An empty result sets _Eof. Both
             ' return Nothing, so callers tell them apart through _Eof and _MsgError.
@@ -321,7 +321,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             qy.Where(New TField("Emp_Id"), OperadoresFiltros.igual, New TValue(empId))
             qy.Where(New TField("CC_Id"), OperadoresFiltros.igual, New TValue(callCenterId))
             ' ordenId is passed whole to TConjunto as the set of order ids to update.
-            qy.Where(New TField("Orden_Id"), OperadoresFiltros.PerteneceA, New TConjunto(ordenId))
+            qy.Where(New TField("Orden_Id"), OperadoresFiltros.En, New TConjunto(ordenId))
 
             ' True reflects only that the update executed. On failure the reason is in _MsgError
             ' and the result is False.

@@ -30,7 +30,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                         .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(empId))
                         .Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(callCenterId))
                         ' The single order is passed as a one-element set.
-                        .Where(New TField("Orden_Id"), OperadoresFiltros.Contenido_En, New TConjunto(ordenId))
+                        .Where(New TField("Orden_Id"), OperadoresFiltros.En, New TConjunto(ordenId))
 
                         If .Execute Then
                             Return True
@@ -97,7 +97,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                 .Where(New TField("Repartidor_Id"), OperadoresFiltros.Igual, New TValue(repartidorId))
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(empresaId))
                 .Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(callCenterId))
-                .Where(New TField("Orden_Id"), OperadoresFiltros.Contenido_En, New TConjunto(listaOrdenes))
+                .Where(New TField("Orden_Id"), OperadoresFiltros.En, New TConjunto(listaOrdenes))
                 If .Execute Then
                     With oUpdate2
                         ' Suborders are not filtered by courier, so every suborder of the listed
@@ -106,7 +106,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                         .SetValue("Estatus_Id", New TValue(estatus))
                         .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(empresaId))
                         .Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(callCenterId))
-                        .Where(New TField("Orden_Id"), OperadoresFiltros.Contenido_En, New TConjunto(listaOrdenes))
+                        .Where(New TField("Orden_Id"), OperadoresFiltros.En, New TConjunto(listaOrdenes))
                         If .Execute Then
                             ' The courier becomes R while en route and D when the orders are
                             ' handed back.
@@ -171,13 +171,13 @@ Partial Public Class TExp_Orden_Encabezado_Par
         Dim _Return As List(Of Object) = Nothing
 
         Try
-            Dim oOEncPar As New TJoin(TTipoJoin.LEFT_JOIN, "Exp_Suborden_Encabezado_Par", "B", True)
+            Dim oOEncPar As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "B", True)
             With oOEncPar
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "CC_ID"), OperadoresFiltros.Igual, New TField("B", "CC_ID"))
                 .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("B", "Orden_Id"))
             End With
-            Dim oOSBodegaPar As New TJoin(TTipoJoin.INNER_JOIN, "Exp_Suborden_Detalle_Par", "C", True)
+            Dim oOSBodegaPar As New TJoin(TTipoJoin.Inner, "Exp_Suborden_Detalle_Par", "C", True)
             With oOSBodegaPar
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("B", "CC_ID"), OperadoresFiltros.Igual, New TField("C", "CC_ID"))
@@ -186,7 +186,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             End With
             ' A left join, so orders with no row in Exp_Estatus still come back, with a null
             ' Estatus_Nombre.
-            Dim oEstatusJoin As New TJoin(TTipoJoin.LEFT_JOIN, "Exp_Estatus", "ES", True)
+            Dim oEstatusJoin As New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             With oEstatusJoin
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
                 .Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
@@ -219,7 +219,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                     oParamQuery.Where(New TDateTOString(New TField("A", "Orden_Fec_Activar"), FormatoFechas.yyyyMMdd, ""), OperadoresFiltros.Igual,
                                       New TValue(fechaActiva.ToString("yyyyMMdd")))
                 Else
-                    oParamQuery.Where(New TDateTOString(New TField("A", "Orden_Inicio_Registro"), FormatoFechas.yyyyMMdd, ""), OperadoresFiltros.Menor_qué,
+                    oParamQuery.Where(New TDateTOString(New TField("A", "Orden_Inicio_Registro"), FormatoFechas.yyyyMMdd, ""), OperadoresFiltros.Menor,
                                       New TValue(fechaActiva.ToString("yyyyMMdd")))
                 End If
 
@@ -229,7 +229,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
                     ' doubled so it stays inside the SQL literal.
                     Dim sqlQuery = New TField("", "(SELECT COUNT(Orden_Id) FROM Exp_Suborden_Encabezado_Par WHERE Emp_Id = '" & empId & "' AND " &
                                               "CC_ID = '" & callCenterId & "' AND Orden_Id = B.Orden_Id AND Suc_Id = '" & CStr(sucursalApoyoId).Replace("'", "''") & "')")
-                    .Where(sqlQuery, OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(sqlQuery, OperadoresFiltros.Diferente, New TValue(0))
                 End If
 
                 If Not IsNothing(estado) Then
@@ -240,17 +240,17 @@ Partial Public Class TExp_Orden_Encabezado_Par
                     ' value adds no filter.
                     Select Case estado
                         Case 0
-                            .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.Contenido_En, New TConjunto("'I', 'O', 'E'"))
-                            .Where(sqlCountQuery, OperadoresFiltros.Distinto, New TValue(0))
+                            .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.En, New TConjunto("'I', 'O', 'E'"))
+                            .Where(sqlCountQuery, OperadoresFiltros.Diferente, New TValue(0))
                         Case 1
-                            .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.No_Contenido_En, New TConjunto("'B', 'F', 'R', 'T', 'V'"))
+                            .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.No_En, New TConjunto("'B', 'F', 'R', 'T', 'V'"))
                             .Where(sqlCountQuery, OperadoresFiltros.Igual, New TValue(0))
 
                     End Select
                 End If
 
                 ' Earliest activation first.
-                .OrdenBy("A", "Orden_Fec_Activar", TipoOrden.ASC)
+                .OrdenBy("A", "Orden_Fec_Activar", TipoOrden.Ascendente)
             End With
 
             With oParamQuery

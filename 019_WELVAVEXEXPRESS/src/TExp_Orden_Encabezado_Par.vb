@@ -118,7 +118,7 @@ Partial Public Class TExp_Orden_Encabezado_Par
             ' than Orden_Id. Every row for that company, centre, location and detail whose status
             ' is in this list gets the same coordinates. The list is passed as one pre-quoted
             ' string.
-            oUpdate.Where(New WELVAVEX.AccesoDatos.TField("Estatus_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto("'C','D','E','F','V','I','O','M'"))
+            oUpdate.Where(New WELVAVEX.AccesoDatos.TField("Estatus_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto("'C','D','E','F','V','I','O','M'"))
 
             If oUpdate.Execute() Then
                 Return True

@@ -46,7 +46,7 @@ Public Class TExp_Orden_Monitor
             ' Maps the analysis state to 1 (any code in mCampos), 2 ('R'), 3 ('T') or 4 (anything
             ' else). Stage 1 filters on these numbers through mOpcion.
             Dim mEstado As New TCase(New TField("", ""), New TValue(4), "Estado")
-            Call mEstado.AddWhen(New TField("A", "Estado"), OperadoresFiltros.Existe, New TConjunto(mCampos), New TValue(1))
+            Call mEstado.AddWhen(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto(mCampos), New TValue(1))
             Call mEstado.AddWhen(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue("R"), New TValue(2))
             Call mEstado.AddWhen(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue("T"), New TValue(3))
 
@@ -104,12 +104,12 @@ Public Class TExp_Orden_Monitor
             Call mExp_Analysis_Tiempos.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
 
             ' The upper bound is the last whole second of the requested day.
-            Call mExp_Analysis_Tiempos.Where(New TField("OE", "Orden_Fec_Activar"), OperadoresFiltros.Menor_igual_que, New TValue(New Date(pFechaActiva.Year, pFechaActiva.Month, pFechaActiva.Day, 23, 59, 59)))
+            Call mExp_Analysis_Tiempos.Where(New TField("OE", "Orden_Fec_Activar"), OperadoresFiltros.MenorOIgual, New TValue(New Date(pFechaActiva.Year, pFechaActiva.Month, pFechaActiva.Day, 23, 59, 59)))
             ' For today's date there is no lower bound, so orders activated on any earlier day
             ' also appear. For any other date, only orders activated within that calendar day are
             ' returned.
             If pFechaActiva.Date <> Now.Date Then
-                Call mExp_Analysis_Tiempos.Where(New TField("OE", "Orden_Fec_Activar"), OperadoresFiltros.Mayor_igual_que, New TValue(New Date(pFechaActiva.Year, pFechaActiva.Month, pFechaActiva.Day, 0, 0, 0)))
+                Call mExp_Analysis_Tiempos.Where(New TField("OE", "Orden_Fec_Activar"), OperadoresFiltros.MayorOIgual, New TValue(New Date(pFechaActiva.Year, pFechaActiva.Month, pFechaActiva.Day, 0, 0, 0)))
             End If
 
             ' First level: one row per order. Items and Filtrado are summed over its detail lines,
@@ -210,10 +210,10 @@ Public Class TExp_Orden_Monitor
             Call mQueryEstado.From(New TFrom(mQuery, "Q"))
             ' Filtrado is summed per group, so a group is kept when at least one of its rows
             ' belongs to the branch. Its other branches' items and totals still count.
-            Call mQueryEstado.Where(New TField("Q", "Filtrado"), OperadoresFiltros.Distinto, New TValue(0))
+            Call mQueryEstado.Where(New TField("Q", "Filtrado"), OperadoresFiltros.Diferente, New TValue(0))
             Call mQueryEstado.Where(New TField("Q", "Estado"), OperadoresFiltros.Igual, New TValue(mOpcion))
             ' Oldest activation first.
-            Call mQueryEstado.OrdenBy(New TField("Q", "Fecha_Activar"), TipoOrden.Ascending)
+            Call mQueryEstado.OrdenBy(New TField("Q", "Fecha_Activar"), TipoOrden.Ascendente)
 
             If mQueryEstado.Open Then
                 If mQueryEstado.RowCount > 0 Then
@@ -302,7 +302,7 @@ Public Class TExp_Orden_Monitor
             Call mRegExpTiempos.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaId))
             Call mRegExpTiempos.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(pCallCenterId))
             Call mRegExpTiempos.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
-            Call mRegExpTiempos.Where(New TField("A", "Estado"), OperadoresFiltros.Existe, New TConjunto(mCampos_Estado))
+            Call mRegExpTiempos.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto(mCampos_Estado))
 
             ' The branch filter is added only for positive ids, so 0 returns every branch.
             If pSucursalId > 0 Then Call mRegExpTiempos.Where(New TField("SE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSucursalId))
@@ -401,8 +401,8 @@ Public Class TExp_Orden_Monitor
             Call mRegistros.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaId))
             Call mRegistros.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(pCallCenterId))
             Call mRegistros.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
-            Call mRegistros.Where(New TField("A", "Estado"), OperadoresFiltros.Existe, New TConjunto(mCampos_Estado))
-            Call mRegistros.OrdenBy("SU", "Suc_Nombre", TipoOrden.Ascending)
+            Call mRegistros.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto(mCampos_Estado))
+            Call mRegistros.OrdenBy("SU", "Suc_Nombre", TipoOrden.Ascendente)
 
             If mRegistros.Open Then
                 If mRegistros.RowCount > 0 Then

@@ -63,38 +63,38 @@ Public Class TExp_Orden_Monitor_Articulo
         Dim Q_Ord_Detalle As TQuery
         Dim _ListaArticulos As New List(Of TRegExp_Orden_Monitor_Articulo)
         Try
-            Dim _Join_OE As New TJoin(TTipoJoin.LeftJoin, "Exp_Orden_Encabezado_Par", "OE", True)
-            _Join_OE.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.opEqual, New TField("A", "Emp_Id"))
-            _Join_OE.Where(New TField("OE", "CC_Id"), OperadoresFiltros.opEqual, New TField("A", "CC_id"))
-            _Join_OE.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.opEqual, New TField("A", "Orden_Id"))
+            Dim _Join_OE As New TJoin(TTipoJoin.Left, "Exp_Orden_Encabezado_Par", "OE", True)
+            _Join_OE.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join_OE.Where(New TField("OE", "CC_Id"), OperadoresFiltros.Igual, New TField("A", "CC_id"))
+            _Join_OE.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
 
-            Dim _Join_SE As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Encabezado_Par", "SE", True)
-            _Join_SE.Where(New TField("SE", "Emp_Id"), OperadoresFiltros.opEqual, New TField("A", "Emp_Id"))
-            _Join_SE.Where(New TField("SE", "Orden_Id"), OperadoresFiltros.opEqual, New TField("A", "Orden_Id"))
-            _Join_SE.Where(New TField("SE", "CC_ID"), OperadoresFiltros.opEqual, New TField("A", "CC_id"))
+            Dim _Join_SE As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "SE", True)
+            _Join_SE.Where(New TField("SE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join_SE.Where(New TField("SE", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
+            _Join_SE.Where(New TField("SE", "CC_ID"), OperadoresFiltros.Igual, New TField("A", "CC_id"))
 
-            Dim _Join_Suc As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "SU", True)
-            _Join_Suc.Where(New TField("SU", "Emp_Id"), OperadoresFiltros.opEqual, New TField("SE", "Emp_Id"))
-            _Join_Suc.Where(New TField("SU", "Suc_Id"), OperadoresFiltros.opEqual, New TField("SE", "Suc_Id"))
+            Dim _Join_Suc As New TJoin(TTipoJoin.Left, "Sucursal", "SU", True)
+            _Join_Suc.Where(New TField("SU", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+            _Join_Suc.Where(New TField("SU", "Suc_Id"), OperadoresFiltros.Igual, New TField("SE", "Suc_Id"))
 
             ' Detail rows are matched on the suborder's Suc_Id as well, so each item stays
             ' with the branch that supplies it.
-            Dim _Join_SD As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Detalle_Par", "SD", True)
-            _Join_SD.Where(New TField("SD", "Emp_Id"), OperadoresFiltros.opEqual, New TField("SE", "Emp_Id"))
-            _Join_SD.Where(New TField("SD", "Suc_Id"), OperadoresFiltros.opEqual, New TField("SE", "Suc_Id"))
-            _Join_SD.Where(New TField("SD", "Orden_Id"), OperadoresFiltros.opEqual, New TField("SE", "Orden_Id"))
-            _Join_SD.Where(New TField("SD", "CC_Id"), OperadoresFiltros.opEqual, New TField("SE", "CC_ID"))
+            Dim _Join_SD As New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "SD", True)
+            _Join_SD.Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
+            _Join_SD.Where(New TField("SD", "Suc_Id"), OperadoresFiltros.Igual, New TField("SE", "Suc_Id"))
+            _Join_SD.Where(New TField("SD", "Orden_Id"), OperadoresFiltros.Igual, New TField("SE", "Orden_Id"))
+            _Join_SD.Where(New TField("SD", "CC_Id"), OperadoresFiltros.Igual, New TField("SE", "CC_ID"))
 
-            Dim _Join_Sup As New TJoin(TTipoJoin.LeftJoin, "Articulo", "AR", True)
-            _Join_Sup.Where(New TField("AR", "Emp_Id"), OperadoresFiltros.opEqual, New TField("SD", "Emp_Id"))
-            _Join_Sup.Where(New TField("AR", "Articulo_Id"), OperadoresFiltros.opEqual, New TField("SD", "Articulo_Id"))
+            Dim _Join_Sup As New TJoin(TTipoJoin.Left, "Articulo", "AR", True)
+            _Join_Sup.Where(New TField("AR", "Emp_Id"), OperadoresFiltros.Igual, New TField("SD", "Emp_Id"))
+            _Join_Sup.Where(New TField("AR", "Articulo_Id"), OperadoresFiltros.Igual, New TField("SD", "Articulo_Id"))
 
             ' This is a left join, like the joins before it, so items whose article has no
             ' image row with Imagen_Principal = 1 are kept with an empty image path.
-            Dim _Join_Sup_Img As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "AI", True)
-            _Join_Sup_Img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.opEqual, New TField("AR", "Emp_Id"))
-            _Join_Sup_Img.Where(New TField("AI", "Articulo_Id"), OperadoresFiltros.opEqual, New TField("AR", "Articulo_Id"))
-            _Join_Sup_Img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.opEqual, New TValue(1))
+            Dim _Join_Sup_Img As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "AI", True)
+            _Join_Sup_Img.Where(New TField("AI", "Emp_Id"), OperadoresFiltros.Igual, New TField("AR", "Emp_Id"))
+            _Join_Sup_Img.Where(New TField("AI", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AR", "Articulo_Id"))
+            _Join_Sup_Img.Where(New TField("AI", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
 
             Q_Ord_Detalle = New TQuery(_Transaccion.Conexion)
             ' DISTINCT folds rows that the joins repeat, such as several analysis rows of one
@@ -114,15 +114,15 @@ Public Class TExp_Orden_Monitor_Articulo
             Q_Ord_Detalle.From(_Join_Sup)
             Q_Ord_Detalle.From(_Join_Sup_Img)
 
-            Q_Ord_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opEqual, New TValue(pEmpresaId))
-            Q_Ord_Detalle.Where(New TField("A", "CC_id"), OperadoresFiltros.opEqual, New TValue(pCallCenterId))
+            Q_Ord_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaId))
+            Q_Ord_Detalle.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(pCallCenterId))
             ' This uses the same Totales filter as the count but has no Estado list, so any
             ' order in the analysis table can be listed.
-            Q_Ord_Detalle.Where(New TField("A", "Estatus"), OperadoresFiltros.opEqual, New TValue("Totales"))
+            Q_Ord_Detalle.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
             If pEsEcommerce Then
-                Q_Ord_Detalle.Where(New TField("OE", "Eco_Venta_Id"), OperadoresFiltros.opEqual, New TValue(pOrdenGrupo))
+                Q_Ord_Detalle.Where(New TField("OE", "Eco_Venta_Id"), OperadoresFiltros.Igual, New TValue(pOrdenGrupo))
             Else
-                Q_Ord_Detalle.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.opEqual, New TValue(pOrdenGrupo))
+                Q_Ord_Detalle.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TValue(pOrdenGrupo))
             End If
 
 

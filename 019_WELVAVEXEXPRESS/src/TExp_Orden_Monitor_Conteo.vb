@@ -76,19 +76,19 @@ Public Class TExp_Orden_Monitor_Conteo
             Dim _Case_Orden_Grupo As New WELVAVEX.AccesoDatos.TCase(New TField("OE", "Orden_Ecommerce"), New TField("OE", "Orden_Id"), "Orden_Grupo")
             _Case_Orden_Grupo.AddWhen(New TValue(1), New TField("OE", "Eco_Venta_Id"))
 
-            Dim _Join_OE As New TJoin(TTipoJoin.LeftJoin, "Exp_Orden_Encabezado_Par", "OE", True)
-            _Join_OE.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.opEqual, New TField("A", "Emp_Id"))
-            _Join_OE.Where(New TField("OE", "CC_Id"), OperadoresFiltros.opEqual, New TField("A", "CC_id"))
-            _Join_OE.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.opEqual, New TField("A", "Orden_Id"))
+            Dim _Join_OE As New TJoin(TTipoJoin.Left, "Exp_Orden_Encabezado_Par", "OE", True)
+            _Join_OE.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _Join_OE.Where(New TField("OE", "CC_Id"), OperadoresFiltros.Igual, New TField("A", "CC_id"))
+            _Join_OE.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
 
 
             ' Nothing is selected from SE. This left join only repeats a row for each
             ' suborder, and the grouping below folds those repeats back into one row per
             ' group.
-            Dim _Join_SE As New TJoin(TTipoJoin.LeftJoin, "Exp_Suborden_Encabezado_Par", "SE", True)
-            _Join_SE.Where(New TField("SE", "Emp_Id"), OperadoresFiltros.opEqual, New TField("OE", "Emp_Id"))
-            _Join_SE.Where(New TField("SE", "Orden_Id"), OperadoresFiltros.opEqual, New TField("OE", "Orden_Id"))
-            _Join_SE.Where(New TField("SE", "CC_ID"), OperadoresFiltros.opEqual, New TField("OE", "CC_Id"))
+            Dim _Join_SE As New TJoin(TTipoJoin.Left, "Exp_Suborden_Encabezado_Par", "SE", True)
+            _Join_SE.Where(New TField("SE", "Emp_Id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
+            _Join_SE.Where(New TField("SE", "Orden_Id"), OperadoresFiltros.Igual, New TField("OE", "Orden_Id"))
+            _Join_SE.Where(New TField("SE", "CC_ID"), OperadoresFiltros.Igual, New TField("OE", "CC_Id"))
 
 
             Q_Ord_Detalle = New TQuery(_Transaccion.Conexion)
@@ -103,12 +103,12 @@ Public Class TExp_Orden_Monitor_Conteo
             Q_Ord_Detalle.From(_Join_OE)
             Q_Ord_Detalle.From(_Join_SE)
 
-            Q_Ord_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opEqual, New TValue(pEmpresaId))
-            Q_Ord_Detalle.Where(New TField("A", "CC_id"), OperadoresFiltros.opEqual, New TValue(pCallCenterId))
+            Q_Ord_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresaId))
+            Q_Ord_Detalle.Where(New TField("A", "CC_id"), OperadoresFiltros.Igual, New TValue(pCallCenterId))
             ' Only the Totales rows are read. Obtener_Articulos_Detalle_Orden uses the same
             ' filter.
-            Q_Ord_Detalle.Where(New TField("A", "Estatus"), OperadoresFiltros.opEqual, New TValue("Totales"))
-            Q_Ord_Detalle.Where(New TField("A", "Estado"), OperadoresFiltros.opIN, New TConjunto(_Estados))
+            Q_Ord_Detalle.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
+            Q_Ord_Detalle.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto(_Estados))
 
             Q_Ord_Detalle_Grupo = New TQuery(_Transaccion.Conexion)
             Q_Ord_Detalle_Grupo.Selected(New TField("B", "Orden_Grupo"))
@@ -125,17 +125,17 @@ Public Class TExp_Orden_Monitor_Conteo
             ' WHEN wins, and a NULL comparison falls through to the default of 1. A_Tiempo is
             ' 0 only when Tiempo_Medio is negative.
             Dim _Case As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(1), "A_Tiempo")
-            _Case.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(0))
+            _Case.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor, New TValue(0), New TValue(0))
             ' Mid time is 1 only when Tiempo_Restante is positive and Tiempo_Medio is
             ' negative.
             Dim _Case_Tiempo_Medio As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(0), "Tiempo_Medio")
-            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(0))
-            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.opEqual, New TValue(0), New TValue(0))
-            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.opLess, New TValue(0), New TValue(1))
+            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor, New TValue(0), New TValue(0))
+            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(0), New TValue(0))
+            _Case_Tiempo_Medio.AddWhen(New TField("C", "Tiempo_Medio"), WELVAVEX.AccesoDatos.OperadoresFiltros.Menor, New TValue(0), New TValue(1))
 
             ' Late is 1 when Tiempo_Restante is 0 or less.
             Dim _Case_Retrasada As New WELVAVEX.AccesoDatos.TCase(New TField("", ""), New TValue(1), "Retrasadas")
-            _Case_Retrasada.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.opHigher, New TValue(0), New TValue(0))
+            _Case_Retrasada.AddWhen(New TField("C", "Tiempo_Restante"), WELVAVEX.AccesoDatos.OperadoresFiltros.Mayor, New TValue(0), New TValue(0))
 
             Q_Ord_Detalle_Grupo_retrasado = New TQuery(_Transaccion.Conexion)
             Q_Ord_Detalle_Grupo_retrasado.Selected(New TSum(_Case, "A_Tiempo"))

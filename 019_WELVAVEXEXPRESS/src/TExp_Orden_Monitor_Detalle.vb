@@ -42,12 +42,12 @@ Public Class TExp_Orden_Monitor_Detalle
             Cliente.AddWhen(New TValue(1), New TField("OE", "Orden_Cliente"))
 
             '-- Relaciones
-            Dim Orden_Encabezado As New TJoin(TTipoJoin.INNER_JOIN, "Exp_Orden_Encabezado_Par", "OE", True)
+            Dim Orden_Encabezado As New TJoin(TTipoJoin.Inner, "Exp_Orden_Encabezado_Par", "OE", True)
             Orden_Encabezado.Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Orden_Encabezado.Where(New TField("OE", "CC_Id"), OperadoresFiltros.Igual, New TField("A", "CC_id"))
             Orden_Encabezado.Where(New TField("OE", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
 
-            Dim Suborden_Encabezado As New TJoin(TTipoJoin.INNER_JOIN, "Exp_Suborden_Encabezado_Par", "SE", True)
+            Dim Suborden_Encabezado As New TJoin(TTipoJoin.Inner, "Exp_Suborden_Encabezado_Par", "SE", True)
             Suborden_Encabezado.Where(New TField("SE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Suborden_Encabezado.Where(New TField("SE", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             Suborden_Encabezado.Where(New TField("SE", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
@@ -55,13 +55,13 @@ Public Class TExp_Orden_Monitor_Detalle
 
             ' This is an inner join, so a sub-order whose branch is missing from Sucursal drops
             ' out of the result.
-            Dim Sucursal As New TJoin(TTipoJoin.INNER_JOIN, "Sucursal", "SU", True)
+            Dim Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "SU", True)
             Sucursal.Where(New TField("SU", "Emp_Id"), OperadoresFiltros.Igual, New TField("SE", "Emp_Id"))
             Sucursal.Where(New TField("SU", "Suc_Id"), OperadoresFiltros.Igual, New TField("SE", "Suc_Id"))
 
             ' This is a left join so orders without an assigned driver still appear;
             ' Repartidor_Nombre is then null and becomes an empty string below.
-            Dim Orden_Repartidor As New TJoin(TTipoJoin.LEFT_JOIN, "Exp_Repartidor", "ER", True)
+            Dim Orden_Repartidor As New TJoin(TTipoJoin.Left, "Exp_Repartidor", "ER", True)
             Orden_Repartidor.Where(New TField("ER", "Emp_id"), OperadoresFiltros.Igual, New TField("OE", "Emp_Id"))
             Orden_Repartidor.Where(New TField("ER", "CC_Id"), OperadoresFiltros.Igual, New TField("OE", "CC_Id"))
             Orden_Repartidor.Where(New TField("ER", "Repartidor_Id"), OperadoresFiltros.Igual, New TField("OE", "Repartidor_Id"))
@@ -102,7 +102,7 @@ Public Class TExp_Orden_Monitor_Detalle
             ' Only the "Totales" rows of the time analysis are read, one per sub-order.
             _Datos.Where(New TField("A", "Estatus"), OperadoresFiltros.Igual, New TValue("Totales"))
             ' Newest orders come first; this matters when an e-commerce sale spans several orders.
-            _Datos.OrdenBy(New TField("OE", "Orden_Id"), TipoOrden.DESC)
+            _Datos.OrdenBy(New TField("OE", "Orden_Id"), TipoOrden.Descendente)
 
             ' pOrdenGrupo is a sale id when pEsEcommerce is true and an order id otherwise.
             If pEsEcommerce Then

@@ -73,11 +73,11 @@ Public Class TExp_Orden_Pago
 
             ' Every key is filtered by equality, so each of the five must be set. A default zero
             ' matches only rows that store zero.
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Qry.Where(New TField("A", "Orden_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Orden_Id))
-            Qry.Where(New TField("A", "CC_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CC_Id))
-            Qry.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Tipo_Id))
-            Qry.Where(New TField("A", "Pago_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Pago_Id))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Qry.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
+            Qry.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
+            Qry.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_Id))
+            Qry.Where(New TField("A", "Pago_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pago_Id))
 
             If Qry.Open Then
                 ' Record_Load reads only the first row, so any extra matches are ignored.
@@ -150,11 +150,11 @@ Public Class TExp_Orden_Pago
 
                 .From(New TFrom("Exp_Orden_Pago", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' An order filter is added only for Orden_Id > 0. Zero or a negative value lists
                 ' every order for the company and cost centre.
-                If _Cols.Orden_Id > 0 Then .Where(New TField("A", "Orden_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Orden_Id))
-                .Where(New TField("A", "CC_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CC_Id))
+                If _Cols.Orden_Id > 0 Then .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
+                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
             End With
 
             If Qry.Open Then

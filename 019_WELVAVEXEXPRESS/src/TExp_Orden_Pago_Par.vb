@@ -73,9 +73,9 @@ Public Class TExp_Orden_Pago_Par
                 .Selected(New TField("A", "*"))
                 .From(New TFrom("Exp_Orden_Pago_Par", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                If _Cols.Orden_Id > 0 Then .Where(New TField("A", "Orden_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Orden_Id))
-                .Where(New TField("A", "CC_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CC_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                If _Cols.Orden_Id > 0 Then .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
+                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
                 If pSoloTarjetas Then .Where(New TField("A", "Tarjeta_id"), OperadoresFiltros.diferente, New TValue(0))
             End With
 

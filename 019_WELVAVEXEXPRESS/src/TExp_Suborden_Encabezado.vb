@@ -52,7 +52,7 @@ Public Class TExp_Suborden_Encabezado
 
             vSql = New TQuery(Me._Transaccion.Conexion)
 
-            vJoin = New TJoin(TTipoJoin.eLeftJoin, "Exp_Estatus", "ES", True)
+            vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
             vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
 
@@ -128,7 +128,7 @@ Public Class TExp_Suborden_Encabezado
 
             vSql = New TQuery(Me._Transaccion.Conexion)
 
-            vJoin = New TJoin(TTipoJoin.eLeftJoin, "Exp_Estatus", "ES", True)
+            vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
             vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
 
@@ -211,7 +211,7 @@ Public Class TExp_Suborden_Encabezado
 
             vSql = New TQuery(Me._Transaccion.Conexion)
 
-            vJoin = New TJoin(TTipoJoin.eLeftJoin, "Exp_Estatus", "ES", True)
+            vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
             vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
 
@@ -240,11 +240,11 @@ Public Class TExp_Suborden_Encabezado
                     .Where(New TField("A", "Orden_Id"), TOperadores.Igual, New TValue(Me._Cols.Orden_Id))
                     'Estados orden
                     If pEstados_Orden.Trim.Length > 0 Then
-                        .Where(New TField("A", "Estatus_Id"), TOperadores.Como, New TValue(pEstados_Orden))
+                        .Where(New TField("A", "Estatus_Id"), TOperadores.Parecido, New TValue(pEstados_Orden))
                     End If
                 Else
                     '   -Estados orden
-                    .Where(New TField("A", "Estatus_Id"), TOperadores.EnConjunto, New TConjunto(pEstados_Orden))
+                    .Where(New TField("A", "Estatus_Id"), TOperadores.En, New TConjunto(pEstados_Orden))
                 End If
                 ' Without an order, the status set filter always applies, even when pEstados_Orden
                 ' is blank.

@@ -57,7 +57,7 @@ Public Class TExp_Suborden_Encabezado_Par
 
             ' The left join keeps sub-headers whose Estatus_id has no row in Exp_Estatus.
             ' Emp_Id is part of the join because status names are kept per company.
-            Dim joinTable01 As New TJoin(TTipoJoin.JOINLEFT, "Exp_Estatus", "ES", True)
+            Dim joinTable01 As New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             joinTable01.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("ES", "Emp_Id"))
             joinTable01.Where(New TField("A", "Estatus_id"), OperadoresFiltros.igual, New TField("ES", "Estatus_id"))
 
@@ -125,7 +125,7 @@ Public Class TExp_Suborden_Encabezado_Par
         Try
             Dim _Dt As New TQuery(_Transaccion.Conexion)
 
-            Dim joinTable01 As New TJoin(TTipoJoin.JOINLEFT, "Exp_Estatus", "ES", True)
+            Dim joinTable01 As New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             joinTable01.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("ES", "Emp_Id"))
             joinTable01.Where(New TField("A", "Estatus_id"), OperadoresFiltros.igual, New TField("ES", "Estatus_id"))
 
@@ -200,7 +200,7 @@ Public Class TExp_Suborden_Encabezado_Par
         Try
             Dim _Dt As New TQuery(_Transaccion.Conexion)
 
-            Dim joinTable01 As New TJoin(TTipoJoin.JOINLEFT, "Exp_Estatus", "ES", True)
+            Dim joinTable01 As New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
             joinTable01.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("ES", "Emp_Id"))
             joinTable01.Where(New TField("A", "Estatus_id"), OperadoresFiltros.igual, New TField("ES", "Estatus_id"))
 
@@ -235,7 +235,7 @@ Public Class TExp_Suborden_Encabezado_Par
                         .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.Diferente, New TValue(pEstados_Orden))
                     End If
                 Else
-                    .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.noIn, New TConjunto(pEstados_Orden))
+                    .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.No_En, New TConjunto(pEstados_Orden))
                 End If
                 .Where(New TField("A", "CC_ID"), OperadoresFiltros.igual, New TValue(_Cols.CC_ID))
                 ' Suc_Id is optional here. Zero or less returns the order's sub-headers from

@@ -205,11 +205,11 @@ Public Class TExp_Zona : Inherits TManagerTable
             End If
 
             ' Any TipoFiltro other than Id or Nombre adds no filter. With Nombre, Zona_Descripcion
-            ' is compared to Param.Nombre through OperadoresFiltros.Empieza_con.
+            ' is compared to Param.Nombre through OperadoresFiltros.Parecido.
             If Param.TipoFiltro = TParam.Id Then
                 _query.Where(New TField("A", "Zona_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                _query.Where(New TField("A", "Zona_Descripcion"), OperadoresFiltros.Empieza_con, New TConjunto(Param.Nombre))
+                _query.Where(New TField("A", "Zona_Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If _query.Open() Then
                 ' An empty result still counts as success. True is returned with _Eof set, so

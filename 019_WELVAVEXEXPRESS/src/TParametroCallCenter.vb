@@ -141,8 +141,8 @@ Public Class TParametroCallCenter
 
             ' Both conditions are needed; without CC_Id the update would reach every center of the
             ' company.
-            q.Where(New TField("Emp_id"), OperadoresFiltros.both_equal, New TValue(_Cols.Emp_id))
-            q.Where(New TField("CC_Id"), OperadoresFiltros.both_equal, New TValue(_Cols.CC_Id))
+            q.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            q.Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
             If q.Execute Then
                 Return True
             Else
@@ -167,8 +167,8 @@ Public Class TParametroCallCenter
         Try
             Dim q As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             q.Table = "Exp_Parametros"
-            q.Where(New TField("Emp_id"), OperadoresFiltros.both_equal, New TValue(_Cols.Emp_id))
-            q.Where(New TField("CC_Id"), OperadoresFiltros.both_equal, New TValue(_Cols.CC_Id))
+            q.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            q.Where(New TField("CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
             If q.Execute Then
                 Return True
             Else
@@ -240,8 +240,8 @@ Public Class TParametroCallCenter
 
             q.From(New TFrom("Exp_Parametros", "A", True))
 
-            q.Where(New TField("A", "Emp_id"), OperadoresFiltros.both_equal, New TValue(_Cols.Emp_id))
-            q.Where(New TField("A", "CC_Id"), OperadoresFiltros.both_equal, New TValue(_Cols.CC_Id))
+            q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            q.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
             If q.Open Then
                 ' On an empty result _Eof becomes True; a failed query leaves _Eof as it was.
                 If q.RowCount > 0 Then
@@ -320,8 +320,8 @@ Public Class TParametroCallCenter
 
             q.From(New TFrom("Exp_Parametros", "A", True))
 
-            q.Where(New TField("A", "Emp_id"), OperadoresFiltros.both_equal, New TValue(_Cols.Emp_id))
-            q.Where(New TField("A", "CC_Id"), OperadoresFiltros.both_equal, New TValue(_Cols.CC_Id))
+            q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            q.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CC_Id))
             If q.Open Then
                 _Eof = (q.RowCount <= 0)
                 Clear()

@@ -210,7 +210,7 @@ Public Class TRepartidor
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 OQuery.Where("A", "Repartidor_Id", OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Sucursal Then
                 OQuery.Where("A", "Suc_Id", OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
@@ -250,7 +250,7 @@ Public Class TRepartidor
             OQuery.Where("A", "CC_Id", OperadoresFiltros.Igual, New TValue(Param.CallCenter_Id))
             OQuery.Where("A", "Repartidor_Id", OperadoresFiltros.Igual, New TValue(Param.Id))
             ' The set is passed as one pre-quoted literal string.
-            OQuery.Where("A", "Estatus_id", OperadoresFiltros.In, New TConjunto("'R','P','F'"))
+            OQuery.Where("A", "Estatus_id", OperadoresFiltros.En, New TConjunto("'R','P','F'"))
 
             If OQuery.Open Then
                 If OQuery.RowCount > 0 Then
@@ -386,7 +386,7 @@ Public Class TRepartidor
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 OQuery.Where("A", "Repartidor_Id", OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Sucursal Then
                 OQuery.Where("A", "Suc_Id", OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             End If
@@ -433,7 +433,7 @@ Public Class TRepartidor
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 OQuery.Where("A", "Repartidor_Id", OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                OQuery.Where("A", "Repartidor_Nombre", OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
 

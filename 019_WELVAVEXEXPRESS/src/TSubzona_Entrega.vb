@@ -145,9 +145,9 @@ Public Class TSubzona_Entrega
                 If Param.TipoFiltro = TParam.ByID Then
                     .Where(New TField("A", "Subzona_id"), , New TValue(Param.Id))
                 ElseIf Param.TipoFiltro = TParam.ByNombres Then
-                    .Where(New TField("A", "Subzona_Nombre"), OperadoresFiltros.Igual_que, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Subzona_Nombre"), OperadoresFiltros.Igual, New TConjunto(Param.Nombre))
                 End If
-                .OrdenBy(New TField("A", "Subzona_Nombre"), TipoOrden.Ascending)
+                .OrdenBy(New TField("A", "Subzona_Nombre"), TipoOrden.Ascendente)
                 If .Open Then
                     ' An empty result still returns True, with Eof set. _Cols is reset because
                     ' List fills only _Data and loads no record.

@@ -157,8 +157,8 @@ Public Class TTiempo
             Dim Sql As TQuery = New TQuery(_Transaccion.Conexion)
             Sql.Selected(New TField("A", "Estatus_Id", "Id"))
             Sql.Selected(New TField("A", "Tiempo_Nombre", "Nombre"))
-            Sql.Selected(New TDateTOString(New TField("A", "Tiempo_Maximo"), FormatoFechas.dia_String_Hora, "Máximo"))
-            Sql.Selected(New TDateTOString(New TField("A", "Tiempo_Cambio"), FormatoFechas.dia_String_Hora, "Cambio"))
+            Sql.Selected(New TDateTOString(New TField("A", "Tiempo_Maximo"), FormatoFechas.YYYYMMddHHmmss, "Máximo"))
+            Sql.Selected(New TDateTOString(New TField("A", "Tiempo_Cambio"), FormatoFechas.YYYYMMddHHmmss, "Cambio"))
             Sql.From(New TFrom("Exp_Tiempo", "A", True))
 
             ' The company filter always applies. TipoFiltro then adds an exact status match or
@@ -167,7 +167,7 @@ Public Class TTiempo
             If Param.TipoFiltro = TParam.id Then
                 Sql.Where(New TField("A", "Estatus_Id"), OperadoresFiltros.Igual, New TValue(Param.Id_String))
             ElseIf Param.TipoFiltro = TParam.nombre Then
-                Sql.Where(New TField("A", "Tiempo_Nombre"), OperadoresFiltros.Semejante_a, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Tiempo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             If Sql.Open Then

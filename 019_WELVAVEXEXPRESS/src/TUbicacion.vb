@@ -225,7 +225,7 @@ Public Class TUbicacion
       If Param.TipoFiltro = TParam.Id Then
         Ocmd.Where(New TField("Ubicacion_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
       ElseIf Param.TipoFiltro = TParam.Nombre Then
-        Ocmd.Where(New TField("Ubicacion_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+        Ocmd.Where(New TField("Ubicacion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
       End If
       Ocmd.OrdenBy(New TField("A", "Ubicacion_Nombre"), TipoOrden.Ascendente)
       If Ocmd.Open Then

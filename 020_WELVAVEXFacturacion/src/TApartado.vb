@@ -193,11 +193,11 @@ Public Class TApartado
             ' Fecha_Act leaves a cancelled layaway untouched. The row is picked by the full key in
             ' _Cols together with this date guard.
             oQuery.Where(New TField("Apartado_Fec_Actualizacion"), OperadoresFiltros.MENOR, New TValue(_Cols.Fecha_Act))
-            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
 
             If oQuery.Execute Then
@@ -239,26 +239,26 @@ Public Class TApartado
             Dim row As DataRow
             oQuery.Selected(New TField("A", "Factura_Cliente"))
             oQuery.From(New TFrom("Ticket_Encabezado", "A", True))
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             ' Both header lookups also require Tipo_Id = 2. A header with any other Tipo_Id counts
             ' as not found.
-            oQuery.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.EQUAL, New TValue(2))
+            oQuery.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(2))
 
             If oQuery.Open Then
                 If oQuery.RowCount = 0 Then
                     oQuery.Clear()
                     oQuery.Selected(New TField("A", "Factura_Cliente"))
                     oQuery.From(New TFrom("Factura_Encabezado", "A", True))
-                    oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-                    oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-                    oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                    oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                    oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
-                    oQuery.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.EQUAL, New TValue(2))
+                    oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+                    oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                    oQuery.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(2))
 
                     If oQuery.Open Then
 
@@ -287,11 +287,11 @@ Public Class TApartado
 
                             oQuery.From(New TFrom("Apartado", "A", True))
 
-                            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-                            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-                            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+                            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+                            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                             If oQuery.Open Then
 
@@ -370,11 +370,11 @@ Public Class TApartado
 
                     oQuery.From(New TFrom("Apartado", "A", True))
 
-                    oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-                    oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-                    oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                    oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                    oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+                    oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+                    oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                     If oQuery.Open Then
 
@@ -470,11 +470,11 @@ Public Class TApartado
 
             oQuery.From(New TFrom("Factura_Encabezado", "A", True))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
                 _Eof = (oQuery.RowCount <= 0)
@@ -562,14 +562,14 @@ Public Class TApartado
                 oQuery.From(New TFrom("Apartado", "A", True))
                 oQuery.From(New TFrom("Recibo", "B", True))
 
-                oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-                oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-                oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
-                oQuery.Where(New TField("B", "Suc_Documento"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                oQuery.Where(New TField("B", "Caja_Documento"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                oQuery.Where(New TField("B", "Documento_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+                oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+                oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                oQuery.Where(New TField("B", "Suc_Documento"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                oQuery.Where(New TField("B", "Caja_Documento"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                oQuery.Where(New TField("B", "Documento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                 If oQuery.Open Then
                     If oQuery.RowCount > 0 Then
@@ -626,26 +626,26 @@ Public Class TApartado
             oQuery.From(New TFrom("Apartado", "A", True))
             oQuery.From(New TFrom("Cliente", "B", True))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.EQUAL, New TValue(_Cols.Estado))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Estado))
 
 
-            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("A", "Emp_Id"))
-            oQuery.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.EQUAL, New TField("A", "Cliente_Id"))
-            oQuery.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.EQUAL, New TValue(pCadena_Id))
+            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oQuery.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
+            oQuery.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(pCadena_Id))
 
             ' AP matches the layaway number, CC the client's cedula, NC the name with LIKE and TC
             ' the phone. Any other value adds no filter, so every layaway of that branch, chain
             ' and state comes back.
             If pTipo_Busqueda = "AP" Then
-                oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(pFiltro))
+                oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFiltro))
             ElseIf pTipo_Busqueda = "CC" Then
-                oQuery.Where(New TField("B", "Cliente_Cedula"), OperadoresFiltros.EQUAL, New TValue(pFiltro))
+                oQuery.Where(New TField("B", "Cliente_Cedula"), OperadoresFiltros.Igual, New TValue(pFiltro))
             ElseIf pTipo_Busqueda = "NC" Then
-                oQuery.Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.LIKE, New TConjunto(pFiltro))
+                oQuery.Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pFiltro))
             ElseIf pTipo_Busqueda = "TC" Then
-                oQuery.Where(New TField("B", "Cliente_Telefono"), OperadoresFiltros.EQUAL, New TValue(pFiltro))
+                oQuery.Where(New TField("B", "Cliente_Telefono"), OperadoresFiltros.Igual, New TValue(pFiltro))
             End If
             If oQuery.Open Then
                 If oQuery.Data.Rows.Count > 0 Then
@@ -680,11 +680,11 @@ Public Class TApartado
             oQuery.Table = "Apartado"
             oQuery.SetValue("Apdo_Estado", New TValue("AN"))
 
-            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "Anular")
@@ -720,11 +720,11 @@ Public Class TApartado
             ' rows.
             oQuery.SetValue("Apartado_Fec_Actualizacion", New TValue(Now))
 
-            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "Anular")
@@ -769,11 +769,11 @@ Public Class TApartado
 
             oQuery.From(New TFrom("Apartado", "A", True))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
 
@@ -816,11 +816,11 @@ Public Class TApartado
 
             oQuery.From(New TFrom("Apartado", "A", True))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
 
@@ -871,20 +871,20 @@ Public Class TApartado
             oQuery.From(New TFrom("Apartado", "A", True))
             oQuery.From(New TFrom("Cliente", "C", True))
 
-            oQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("A", "Emp_Id"))
-            oQuery.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.EQUAL, New TField("A", "Cliente_Id"))
+            oQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oQuery.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.EQUAL, New TValue("CA"))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("CA"))
             ' Both bounds are inclusive on a date-time column. A pFechaFinal at midnight leaves
             ' out rows later that same day.
-            oQuery.Where(New TField("A", "Apdo_Factura_Fecha"), OperadoresFiltros.MAYORIGUAL, New TValue(pFechaInicio))
-            oQuery.Where(New TField("A", "Apdo_Factura_Fecha"), OperadoresFiltros.MENORIGUAL, New TValue(pFechaFinal))
+            oQuery.Where(New TField("A", "Apdo_Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaInicio))
+            oQuery.Where(New TField("A", "Apdo_Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaFinal))
 
-            oQuery.OrdenBy(New TField("Fecha"), TipoOrden.Ascendent)
-            oQuery.OrdenBy(New TField("A", "Cliente_Id"), TipoOrden.Ascendent)
+            oQuery.OrdenBy(New TField("Fecha"), TipoOrden.Ascendente)
+            oQuery.OrdenBy(New TField("A", "Cliente_Id"), TipoOrden.Ascendente)
 
             If oQuery.Open Then
                 If oQuery.RowCount > 0 Then
@@ -929,19 +929,19 @@ Public Class TApartado
             oQuery.From(New TFrom("Apartado_Encabezado", "B", True))
             oQuery.From(New TFrom("Cliente", "C", True))
 
-            oQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("A", "Emp_Id"))
-            oQuery.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.EQUAL, New TField("A", "Cliente_Id"))
-            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("A", "Emp_Id"))
-            oQuery.Where(New TField("B", "TipoDoc_Id"), OperadoresFiltros.EQUAL, New TField("A", "TipoDoc_Id"))
-            oQuery.Where(New TField("B", "Suc_Id"), OperadoresFiltros.EQUAL, New TField("A", "Suc_Id"))
-            oQuery.Where(New TField("B", "Caja_Id"), OperadoresFiltros.EQUAL, New TField("A", "Caja_Id"))
-            oQuery.Where(New TField("B", "Factura_Id"), OperadoresFiltros.EQUAL, New TField("A", "Factura_Id"))
+            oQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oQuery.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
+            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            oQuery.Where(New TField("B", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_Id"))
+            oQuery.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            oQuery.Where(New TField("B", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+            oQuery.Where(New TField("B", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
                 If oQuery.RowCount > 0 Then
@@ -960,14 +960,14 @@ Public Class TApartado
                     oQueryDet.From(New TFrom("Articulo_Info", "B", True))
 
 
-                    oQueryDet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("A", "Emp_Id"))
-                    oQueryDet.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.EQUAL, New TField("A", "Articulo_Id"))
+                    oQueryDet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                    oQueryDet.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                    oQueryDet.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-                    oQueryDet.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-                    oQueryDet.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-                    oQueryDet.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-                    oQueryDet.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+                    oQueryDet.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    oQueryDet.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+                    oQueryDet.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    oQueryDet.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    oQueryDet.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                     ' Detalle is added only when lines exist, so the printing side must cope with
                     ' its absence. Lines are dropped when their article has no Articulo_Info row.
@@ -1006,11 +1006,11 @@ Public Class TApartado
             oQuery.Table = "Apartado"
             oQuery.SetValue("Apdo_Impreso", New TValue(True))
 
-            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If Not oQuery.Execute() Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "EstadoImpreso_Apartado")
@@ -1563,11 +1563,11 @@ Public Class TApartado
             oQuery.SetValue("Detalle_Devuelto", New TValue(True))
             oQuery.SetValue("Detalle_Fecha_Dev", New TValue(Now))
 
-            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If Not oQuery.Execute Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oQuery.MSG_Error, "DevolverSeries")
@@ -2020,11 +2020,11 @@ Public Class TApartado
             oQuery.From(New TFrom(pTabla, "A", True))
 
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
                 If oQuery.RowCount > 0 Then
@@ -2089,15 +2089,15 @@ Public Class TApartado
             oQuery.From(New TFrom("Articulo_Info", "B", True))
 
 
-            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.EQUAL, New TField("B", "Emp_Id"))
-            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.EQUAL, New TValue(TTipoDoc.APARTADO))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.EQUAL, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            oQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.APARTADO))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
-            oQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.EQUAL, New TField("A", "Articulo_Id"))
+            oQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             If oQuery.Open Then
 

@@ -41,13 +41,13 @@ Partial Public Class TApartadoEncabezado
                     .Where(New TField("B", "Cliente_Cedula"), OperadoresFiltros.Igual, New TValue(pFiltro))
                 ElseIf pTipo_Busqueda = "NC" Then
                     'nombre del cliente
-                    .Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Similar, New TConjunto(pFiltro))
+                    .Where(New TField("B", "Cliente_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pFiltro))
                 ElseIf pTipo_Busqueda = "TC" Then
                     'telefono de cliente
                     .Where(New TField("B", "Cliente_Telefono"), OperadoresFiltros.Igual, New TValue(pFiltro))
                 ElseIf pTipo_Busqueda = "TO" Then
                     'Todas las columnas de la consulta
-                    .Where(New TField("convert(varchar,A.Factura_Id) + B.Cliente_Cedula + B.Cliente_Nombre + B.Cliente_Telefono"), OperadoresFiltros.Similar, New TConjunto(pFiltro))
+                    .Where(New TField("convert(varchar,A.Factura_Id) + B.Cliente_Cedula + B.Cliente_Nombre + B.Cliente_Telefono"), OperadoresFiltros.Parecido, New TConjunto(pFiltro))
                 End If
             End With
 
@@ -263,7 +263,7 @@ Partial Public Class TApartadoEncabezado
                 ' Now.Date is today at midnight, so a layaway due today is already listed. A
                 ' due value that includes a later time of day today is not listed until
                 ' tomorrow.
-                .Where(New TField("A", "Apdo_Vencimiento"), OperadoresFiltros.MenorIgual, New TValue(Now.Date))
+                .Where(New TField("A", "Apdo_Vencimiento"), OperadoresFiltros.MenorOIgual, New TValue(Now.Date))
                 .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
             End With
 
@@ -316,7 +316,7 @@ Partial Public Class TApartadoEncabezado
                     ' A serial's warranty ends at Detalle_Fecha plus Detalle_DiasGarantia
                     ' days. A serial sold 10 days ago with 30 days of warranty has 20 days
                     ' left and keeps its line, but one sold 40 days ago drops out.
-                    Existe.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Mas, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorIgual, New TValue(Now))
+                    Existe.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
                     ' The serialized lines are limited to those with at least one serial still
                     ' under warranty. This happens only when the company parameter turns off

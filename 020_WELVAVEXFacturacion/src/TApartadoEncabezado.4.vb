@@ -122,8 +122,8 @@ Partial Public Class TApartadoEncabezado
 
             ' Results are grouped by branch name, with the highest document number first within
             ' each branch.
-            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("S", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Asc)
-            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), WELVAVEX.AccesoDatos.TipoOrden.Desc)
+            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("S", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), WELVAVEX.AccesoDatos.TipoOrden.Descendente)
 
             If Query.Open Then
                 _Eof = Query.RowCount <= 0
@@ -205,8 +205,8 @@ Partial Public Class TApartadoEncabezado
                 Query.Where(New WELVAVEX.AccesoDatos.TField("E", "Factura_Cliente"), 6, New WELVAVEX.AccesoDatos.TConjunto(Param.Nombre))
             End If
 
-            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("S", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Asc)
-            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Id"), WELVAVEX.AccesoDatos.TipoOrden.Desc)
+            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("S", "Suc_Nombre"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
+            Query.OrdenBy(New WELVAVEX.AccesoDatos.TField("A", "Recibo_Id"), WELVAVEX.AccesoDatos.TipoOrden.Descendente)
 
             If Query.Open Then
                 _Eof = Query.RowCount <= 0

@@ -101,7 +101,7 @@ Partial Public Class TApartadoEncabezado
                 ' Unless expired serials are requested, a row is kept only while Detalle_Fecha
                 ' plus Detalle_DiasGarantia is at or after the current moment. Now is the local
                 ' clock of this machine when the query is built, not the database server's clock.
-                qry.Where(New TExpOperation(New TField("A", "Detalle_Fecha"), OperacionExp.Add, New TField("A", "Detalle_DiasGarantia")), OperadoresFiltros.MayorIgual, New TValue(Now))
+                qry.Where(New TExpOperation(New TField("A", "Detalle_Fecha"), OperacionExp.Suma, New TField("A", "Detalle_DiasGarantia")), OperadoresFiltros.MayorOIgual, New TValue(Now))
             End If
 
 

@@ -85,8 +85,8 @@ Public Class TBonificacion
             MUpdate.SetValue("Bonificacion_Fec_Actualizacion", New TValue(Now))
             ' Ids repeat across companies, so every update, delete and lookup filters on both
             ' Emp_id and Bonificacion_id.
-            MUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MUpdate.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            MUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MUpdate.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
 
             If MUpdate.Execute Then
                 Return Modificar_Detalle()
@@ -120,13 +120,13 @@ Public Class TBonificacion
             If Not Op Then Throw New Exception(_MsgError)
             MDelete = New TDelete(Me._Transaccion.Conexion)
             MDelete.Table = "PV_Bonificacion_Cliente"
-            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
             If Not MDelete.Execute Then Throw New Exception(MDelete.MSG_Error)
             MDelete = New TDelete(Me._Transaccion.Conexion)
             MDelete.Table = "PV_Bonificacion_Encabezado"
-            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
 
             If Not MDelete.Execute Then Throw New Exception(MDelete.MSG_Error)
             Call _Transaccion.Commit()
@@ -159,10 +159,10 @@ Public Class TBonificacion
             ' This is an inner join on Emp_id and Articulo_id. A promotion whose article has no
             ' Articulo_Info row for the same company is not found.
             MQuery.From(New TFrom("Articulo_Info", "B", True))
-            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
-            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Iguales, New TField("A", "Emp_id"))
-            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Iguales, New TField("A", "Articulo_id"))
+            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
+            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
             If MQuery.Open Then
                 If MQuery.RowCount > 0 Then
@@ -210,20 +210,20 @@ Public Class TBonificacion
             MQuery.Selected(New TField("A", "Bonificacion_Cantidad", "Cantidad"))
             ' Dates are returned as ISO strings for display. Lista keeps them as dates because it
             ' assigns them to Fecha_Inicio and Fecha_Fin.
-            MQuery.Selected(New TDateTOString(New TField("A", "Bonificacion_Fecha_Inicio"), FormatoFechas.ISO, "Inicia"))
-            MQuery.Selected(New TDateTOString(New TField("A", "Bonificacion_Fecha_Fin"), FormatoFechas.ISO, "Finaliza"))
+            MQuery.Selected(New TDateTOString(New TField("A", "Bonificacion_Fecha_Inicio"), FormatoFechas.YYYYMMdd, "Inicia"))
+            MQuery.Selected(New TDateTOString(New TField("A", "Bonificacion_Fecha_Fin"), FormatoFechas.YYYYMMdd, "Finaliza"))
             MQuery.From(New TFrom("PV_Bonificacion_Encabezado", "A", True))
             MQuery.From(New TFrom("Articulo_Info", "B", True))
-            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(Param.Empresa))
+            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+                MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Iguales, New TField("A", "Emp_id"))
-            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Iguales, New TField("A", "Articulo_id"))
+            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
             ' Name filtering here is an exact match. Lista uses a Semejante match with TConjunto
             ' instead.
             If Param.TipoFiltro = TParam.Nombre Then
-                MQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Iguales, New TValue(Param.Nombre))
+                MQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
             ' Zero rows still count as success. Callers tell an empty result apart through _Eof,
             ' not through the return value.
@@ -267,14 +267,14 @@ Public Class TBonificacion
             MQuery.Selected(New TField("A", "Bonificacion_Fecha_Fin", "Finaliza"))
             MQuery.From(New TFrom("PV_Bonificacion_Encabezado", "A", True))
             MQuery.From(New TFrom("Articulo_Info", "B", True))
-            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(Param.Empresa))
+            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(Param.Id))
+                MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
-            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Iguales, New TField("A", "Emp_id"))
-            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Iguales, New TField("A", "Articulo_id"))
+            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
             If Param.TipoFiltro = TParam.Nombre Then
-                MQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+                MQuery.Where(New TField("B", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If MQuery.Open Then
                 ' Rows are projected by the aliases set in the Selected calls above. Renaming an
@@ -312,10 +312,10 @@ Public Class TBonificacion
             MQuery.Selected(New TField("B", "Cliente_Nombre", "Nombre"))
             MQuery.From(New TFrom("PV_Bonificacion_Cliente", "A", True))
             MQuery.From(New TFrom("Cliente", "B", True))
-            MQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MQuery.Where(New TField("A", "Bonificacion_Id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
-            MQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Iguales, New TField("A", "Emp_Id"))
-            MQuery.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Iguales, New TField("A", "Cliente_Id"))
+            MQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MQuery.Where(New TField("A", "Bonificacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
+            MQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            MQuery.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
             If MQuery.Open Then
                 ' The table is appended to _Data without clearing first. Guardar_Clientes reads
                 ' Tables(0), so the client table has to be the first table when that is called.
@@ -350,8 +350,8 @@ Public Class TBonificacion
             Mins = New TInsert(_Transaccion.Conexion)
             Mdel = New TDelete(_Transaccion.Conexion)
             Mdel.Table = "PV_Bonificacion_Cliente"
-            Mdel.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            Mdel.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            Mdel.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Mdel.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
             If Mdel.Execute Then
                 Mins.Table = "PV_Bonificacion_Cliente"
                 ' Each row of _Data.Tables(0) must carry the client id in a column named "Id",
@@ -417,7 +417,7 @@ Public Class TBonificacion
         MQuery = New TQuery(Me._Transaccion.Conexion)
         MQuery.Selected(New TMax(New TField("A", "Bonificacion_Id"), "Maximo"))
         MQuery.From(New TFrom("PV_Bonificacion_Encabezado", "A", True))
-        MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
+        MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
         If MQuery.Open Then
             If IsDBNull(MQuery.Data.Rows(0)("Maximo")) Then
                 Return 1
@@ -487,8 +487,8 @@ Public Class TBonificacion
 
             MDelete = New TDelete(Me._Transaccion.Conexion)
             MDelete.Table = "PV_Bonificacion_Detalle"
-            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
+            MDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MDelete.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
             If MDelete.Execute Then
                 Return True
             Else
@@ -514,10 +514,10 @@ Public Class TBonificacion
             MQuery.Selected(New TField("A", "Detalle_Cantidad_Bonificada", "Cantidad"))
             MQuery.From(New TFrom("PV_Bonificacion_Detalle", "A", True))
             MQuery.From(New TFrom("Articulo_Info", "B", True))
-            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-            MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Bonificacion_id))
-            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Iguales, New TField("A", "Emp_id"))
-            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Iguales, New TField("A", "Articulo_id"))
+            MQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            MQuery.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
+            MQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            MQuery.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
             If MQuery.Open Then
                 If MQuery.RowCount > 0 Then
                     _Cols.Detalles = (From A In MQuery.Data.Rows Select New TRegBonificacionDetalle With {

@@ -69,9 +69,9 @@ Public Class TBonificacionCliente
 
             DSql.Table = "PV_Bonificacion_Cliente"
             ' All three key columns are matched, so at most the one entry held in Col is removed.
-            DSql.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            DSql.Where(New TField("Bonificacion_id"), OperadoresFiltros._Igual, New TValue(_Cols.Bonificacion_id))
-            DSql.Where(New TField("Cliente_id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_id))
+            DSql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            DSql.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
+            DSql.Where(New TField("Cliente_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_id))
 
             If DSql.Execute Then
                 Return True
@@ -95,9 +95,9 @@ Public Class TBonificacionCliente
             QSql.Selected(New TField("A", "Cliente_id"))
             QSql.From(New TFrom("PV_Bonificacion_Cliente", "A", True))
 
-            QSql.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            QSql.Where(New TField("Bonificacion_id"), OperadoresFiltros._Igual, New TValue(_Cols.Bonificacion_id))
-            QSql.Where(New TField("Cliente_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Cliente_id))
+            QSql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            QSql.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
+            QSql.Where(New TField("Cliente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cliente_id))
 
             ' On a hit, only the first row is loaded into Col. On a miss, it returns False with
             ' Eof set and Col cleared.
@@ -135,13 +135,13 @@ Public Class TBonificacionCliente
             QSql.From(New TFrom("PV_Bonificacion_Cliente", "A", True))
             QSql.From(New TFrom("Cliente", "B", True))
 
-            QSql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            QSql.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros._Igual, New TValue(_Cols.Bonificacion_id))
+            QSql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            QSql.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
 
             ' Joins each entry to its customer by company and customer id. The result columns are
             ' Id and Nombre.
-            QSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
-            QSql.Where(New TField("B", "Cliente_Id"), OperadoresFiltros._Igual, New TField("A", "Cliente_id"))
+            QSql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            QSql.Where(New TField("B", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_id"))
 
             If QSql.Open Then
 
@@ -175,8 +175,8 @@ Public Class TBonificacionCliente
             Dim QSql As New TQuery(_Transaccion.Conexion)
             QSql.Selected(New TField("A", "Cliente_id", "Id"))
             QSql.From(New TFrom("PV_Bonificacion_Cliente", "A", True))
-            QSql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            QSql.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            QSql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            QSql.Where(New TField("A", "Bonificacion_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             If QSql.Open Then
                 ' Only Cliente_id is filled; Emp_id and Bonificacion_id are left at their defaults
                 ' in each record.
@@ -247,19 +247,19 @@ Public Class TBonificacionCliente
 
             QSql.From(New TFrom("Cliente", "A", True))
 
-            QSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            QSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.Clientes <> "Todos" Then
-                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._In, New TConjunto(Param.Clientes))
+                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(Param.Clientes))
             Else
-                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Diferente, New TValue(0))
+                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
 
             ' A non-empty Filtro restricts customers to those types through an IN set.
             If Param.Filtro <> String.Empty Then
-                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._In, New TConjunto(Param.Filtro))
+                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.En, New TConjunto(Param.Filtro))
             Else
-                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Diferente, New TValue(Param.Filtro))
+                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Diferente, New TValue(Param.Filtro))
             End If
 
 
@@ -301,18 +301,18 @@ Public Class TBonificacionCliente
 
             QSql.From(New TFrom("Cliente", "A", True))
 
-            QSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
+            QSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
             If Param.Clientes <> "Todos" Then
-                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._In, New TConjunto(Param.Clientes))
+                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(Param.Clientes))
             Else
-                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros._Diferente, New TValue(0))
+                QSql.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
 
             If Param.Filtro <> String.Empty Then
-                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._In, New TConjunto(Param.Filtro))
+                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.En, New TConjunto(Param.Filtro))
             Else
-                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros._Diferente, New TValue(Param.Filtro))
+                QSql.Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Diferente, New TValue(Param.Filtro))
             End If
 
 
@@ -346,8 +346,8 @@ Public Class TBonificacionCliente
             Dim DSql As New TDelete(_Transaccion.Conexion)
 
             DSql.Table = "PV_Bonificacion_Cliente"
-            DSql.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            DSql.Where(New TField("Bonificacion_id"), OperadoresFiltros._Igual, New TValue(_Cols.Bonificacion_id))
+            DSql.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            DSql.Where(New TField("Bonificacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bonificacion_id))
 
             If Not DSql.Execute Then
                 Throw New System.Exception(DSql.MSG_Error)

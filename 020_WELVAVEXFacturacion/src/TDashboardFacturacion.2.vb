@@ -60,31 +60,31 @@ Partial Public Class TDashboardFacturacion : Inherits TManagerTable
 
                 ' The joins are equality filters, so a branch without a matching type, zone or
                 ' level row drops out of the result entirely.
-                QGet.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-                QGet.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-                QGet.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
-                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-                QGet.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+                QGet.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                QGet.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                QGet.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
+                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                QGet.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
                 ' Nivel2 is keyed by its parent Nivel1 as well, and Nivel3 by both parents, so a
                 ' level id alone is not unique.
-                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-                QGet.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+                QGet.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-                QGet.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-                QGet.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+                QGet.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+                QGet.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+                QGet.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+                QGet.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
                 ' Rows with company id 0 are excluded from all three sources.
-                QGet.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
+                QGet.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
                 ' Now keeps the time of day, so the 91-day cutoff falls at the current clock time
                 ' rather than at midnight.
-                QGet.Where(New TField("A", "Fecha_Id"), OperadoresFiltros._Mayor_o_Igual, New TValue(Now.AddDays(-91)))
+                QGet.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Now.AddDays(-91)))
 
                 ' Drops the time of day so the ranges below start at midnight.
                 Dim _FechaHoy As Date = CDate(Now.ToShortDateString)
@@ -119,30 +119,30 @@ Partial Public Class TDashboardFacturacion : Inherits TManagerTable
                 QGetFac.From(New TFrom("Nivel2", "F", True))
                 QGetFac.From(New TFrom("Nivel3", "G", True))
 
-                QGetFac.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-                QGetFac.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-                QGetFac.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
-                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-                QGetFac.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+                QGetFac.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                QGetFac.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                QGetFac.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
+                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                QGetFac.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
-                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-                QGetFac.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+                QGetFac.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-                QGetFac.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-                QGetFac.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+                QGetFac.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+                QGetFac.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+                QGetFac.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+                QGetFac.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
                 ' This is a half-open range from today up to but not including tomorrow. It covers
                 ' the whole day whatever time is stored in Factura_Fecha.
-                QGetFac.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_o_Igual, New TValue(Format(_FechaHoy, "yyyyMMdd")))
-                QGetFac.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(_FechaHoy.AddDays(1), "yyyyMMdd")))
-                QGetFac.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
+                QGetFac.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(_FechaHoy, "yyyyMMdd")))
+                QGetFac.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(_FechaHoy.AddDays(1), "yyyyMMdd")))
+                QGetFac.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 ' The ticket query reads the same Factura_ column names from Ticket_Encabezado and
                 ' uses the same aliases, so its rows line up with the invoice rows in the union.
@@ -177,28 +177,28 @@ Partial Public Class TDashboardFacturacion : Inherits TManagerTable
                 QGetTiq.From(New TFrom("Nivel2", "F", True))
                 QGetTiq.From(New TFrom("Nivel3", "G", True))
 
-                QGetTiq.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-                QGetTiq.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-                QGetTiq.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
-                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-                QGetTiq.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+                QGetTiq.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                QGetTiq.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                QGetTiq.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
+                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                QGetTiq.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
-                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-                QGetTiq.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+                QGetTiq.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-                QGetTiq.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-                QGetTiq.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+                QGetTiq.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+                QGetTiq.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+                QGetTiq.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+                QGetTiq.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
-                QGetTiq.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_o_Igual, New TValue(Format(_FechaHoy, "yyyyMMdd")))
-                QGetTiq.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(_FechaHoy.AddDays(1), "yyyyMMdd")))
-                QGetTiq.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
+                QGetTiq.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(_FechaHoy, "yyyyMMdd")))
+                QGetTiq.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(_FechaHoy.AddDays(1), "yyyyMMdd")))
+                QGetTiq.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 '_________________________________________________________________________________
                 myUnion.AddSql(QGet)

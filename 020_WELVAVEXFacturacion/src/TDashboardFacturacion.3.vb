@@ -68,40 +68,40 @@ Partial Public Class TDashboardFacturacion
             Lsql.From(New TFrom("Estadistica_Vta_Dia_Sucursal", "A", True))
             Lsql.From(New TFrom("Sucursal_Meta", "H", True))
 
-            Lsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Lsql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+            Lsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Lsql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            Lsql.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Lsql.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
 
-            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            Lsql.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            Lsql.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
-            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-            Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+            Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-            Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-            Lsql.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+            Lsql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            Lsql.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+            Lsql.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+            Lsql.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
-            Lsql.Where(New TField("H", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Lsql.Where(New TField("H", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
+            Lsql.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Lsql.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             ' The goal row is matched by period, so a branch with no Sucursal_Meta row for that
             ' month drops out of this query. ISNULL only covers goal columns that exist but are
             ' null.
-            Lsql.Where(New TField("H", "Periodo"), OperadoresFiltros._Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Fecha_Id))  +  RIGHT(100 + Datepart(mm,A.Fecha_Id),2)"))
+            Lsql.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Fecha_Id))  +  RIGHT(100 + Datepart(mm,A.Fecha_Id),2)"))
 
             ' Rows with Emp_Id or Suc_Id 0 are excluded in every source.
-            Lsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
-            Lsql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Distinto, New TValue(0))
+            Lsql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            Lsql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             ' Now still holds the time of day, so the cutoff is 91 days back at the current clock
             ' time, about the last three months of daily statistics.
-            Lsql.Where(New TField("A", "Fecha_Id"), OperadoresFiltros._Mayor_Igual, New TValue(Now.AddDays(-91)))
+            Lsql.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Now.AddDays(-91)))
 
             ' Today at midnight. The round trip through the short date string drops the time part.
             Dim FechaHoy As Date = CDate(Now.ToShortDateString)
@@ -142,37 +142,37 @@ Partial Public Class TDashboardFacturacion
             Lsql2.From(New TFrom("Nivel3", "G", True))
             Lsql2.From(New TFrom("Sucursal_Meta", "H", True))
 
-            Lsql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Lsql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+            Lsql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Lsql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            Lsql2.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
+            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Lsql2.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
 
-            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            Lsql2.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            Lsql2.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
-            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-            Lsql2.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+            Lsql2.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-            Lsql2.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-            Lsql2.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+            Lsql2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            Lsql2.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+            Lsql2.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+            Lsql2.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
-            Lsql2.Where(New TField("H", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Lsql2.Where(New TField("H", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Lsql2.Where(New TField("H", "Periodo"), OperadoresFiltros._Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
+            Lsql2.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Lsql2.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Lsql2.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
 
-            Lsql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
-            Lsql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Distinto, New TValue(0))
+            Lsql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            Lsql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             ' Today's invoices, from today up to, but not including, tomorrow. Both bounds are
             ' passed as yyyyMMdd strings.
-            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(Format(FechaHoy, "yyyyMMdd")))
-            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
+            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(FechaHoy, "yyyyMMdd")))
+            Lsql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
 
             Dim LsumE2 As New TSum(New TField("A", "Factura_Exento_Bruto"), "Exento")
             Dim LsumG2 As New TSum(New TField("A", "Factura_Gravado_Bruto"), "Gravado")
@@ -208,37 +208,37 @@ Partial Public Class TDashboardFacturacion
             Lsql3.From(New TFrom("Ticket_Encabezado", "A", True))
             Lsql3.From(New TFrom("Sucursal_Meta", "H", True))
 
-            Lsql3.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Lsql3.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+            Lsql3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Lsql3.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            Lsql3.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros._Igual, New TField("C", "TipoSucursal_Id"))
+            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            Lsql3.Where(New TField("B", "TipoSucursal_Id"), OperadoresFiltros.Igual, New TField("C", "TipoSucursal_Id"))
 
-            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            Lsql3.Where(New TField("B", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            Lsql3.Where(New TField("B", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
-            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("E", "Nivel1_id"))
+            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_id"))
 
-            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("F", "Nivel1_id"))
-            Lsql3.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("F", "Nivel2_id"))
+            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("F", "Nivel1_id"))
+            Lsql3.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("F", "Nivel2_id"))
 
-            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros._Igual, New TField("G", "Nivel1_id"))
-            Lsql3.Where(New TField("B", "Nivel2_id"), OperadoresFiltros._Igual, New TField("G", "Nivel2_id"))
-            Lsql3.Where(New TField("B", "Nivel3_id"), OperadoresFiltros._Igual, New TField("G", "Nivel3_id"))
+            Lsql3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            Lsql3.Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("G", "Nivel1_id"))
+            Lsql3.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
+            Lsql3.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
-            Lsql3.Where(New TField("H", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Lsql3.Where(New TField("H", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Lsql3.Where(New TField("H", "Periodo"), OperadoresFiltros._Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
+            Lsql3.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Lsql3.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Lsql3.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
 
             ' Tickets are filtered on a column named Factura_Fecha, the same as invoices, with the
             ' same today-to-tomorrow range.
-            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(Format(FechaHoy, "yyyyMMdd")))
-            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
-            Lsql3.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Distinto, New TValue(0))
-            Lsql3.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Distinto, New TValue(0))
+            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(FechaHoy, "yyyyMMdd")))
+            Lsql3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(FechaHoy.AddDays(+1), "yyyyMMdd")))
+            Lsql3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            Lsql3.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ' A union pairs columns by position, so all three queries must select the same columns
             ' in the same order. The same branch and period can come back as one row per source;

@@ -183,7 +183,7 @@ Partial Public Class TDashboardFacturacion
             Sql1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             ' The two bounds keep invoices from today's midnight inclusive and strictly before
             ' tomorrow's.
-            Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(Hoy, "yyyyMMdd")))
+            Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(Hoy, "yyyyMMdd")))
             Sql1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
 
 
@@ -249,7 +249,7 @@ Partial Public Class TDashboardFacturacion
             Sql2.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Sql2.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             Sql2.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
-            Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Format(Hoy, "yyyyMMdd")))
+            Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(Hoy, "yyyyMMdd")))
             Sql2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Hoy.AddDays(1), "yyyyMMdd")))
             Sql2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Diferente, New TValue(0))
             Sql2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))

@@ -107,7 +107,7 @@ Partial Public Class TDashboardFacturacion
             Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
             ' The cutoff is 91 days before the current moment, time of day included, rather than a
             ' calendar-month boundary.
-            Sql.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.Mayor_igual, New TValue(Now.AddDays(-91)))
+            Sql.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Now.AddDays(-91)))
             ' Only branches with a positive average-ticket target appear in the result.
             Sql.Where(New TField("H", "Monto_Ticket_Promedio"), OperadoresFiltros.Mayor, New TValue(0))
 
@@ -177,7 +177,7 @@ Partial Public Class TDashboardFacturacion
             Sql_Metas.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))
             ' Half-open range from midnight today to midnight tomorrow. It takes every invoice
             ' dated today whatever its time, and none from tomorrow.
-            Sql_Metas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_igual, New TValue(Format(Fecha_Limite, "yyyyMMdd")))
+            Sql_Metas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(Fecha_Limite, "yyyyMMdd")))
             Sql_Metas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Fecha_Limite.AddDays(1), "yyyyMMdd")))
             Sql_Metas.Where(New TField("H", "Monto_Ticket_Promedio"), OperadoresFiltros.Mayor, New TValue(0))
 
@@ -238,7 +238,7 @@ Partial Public Class TDashboardFacturacion
             Sql_Promedio_Ticket.Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             Sql_Promedio_Ticket.Where(New TField("H", "Periodo"), OperadoresFiltros.Igual, New TField("Convert(Varchar,Datepart(yyyy,A.Factura_Fecha))  +  RIGHT(100 + Datepart(mm,A.Factura_Fecha),2)"))
             ' Same today-only half-open range as the invoice query.
-            Sql_Promedio_Ticket.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_igual, New TValue(Format(Fecha_Limite, "yyyyMMdd")))
+            Sql_Promedio_Ticket.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(Fecha_Limite, "yyyyMMdd")))
             Sql_Promedio_Ticket.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(Fecha_Limite.AddDays(1), "yyyyMMdd")))
             Sql_Promedio_Ticket.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Mayor, New TValue(0))
             Sql_Promedio_Ticket.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Mayor, New TValue(0))

@@ -88,7 +88,7 @@ Partial Class TDashboardFacturacion
             ' The range is half-open, from today at midnight up to but not including tomorrow at
             ' midnight, so documents with any time today are counted. The yyyyMMdd literal is read
             ' by SQL Server the same way under any language setting.
-            oQCab_F.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(Format(dFecha, "yyyyMMdd")))
+            oQCab_F.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(dFecha, "yyyyMMdd")))
             oQCab_F.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(dFecha.AddDays(1), "yyyyMMdd")))
             ' Leaves out any row whose company id is zero or negative.
             oQCab_F.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Mayor, New TValue(0))
@@ -142,7 +142,7 @@ Partial Class TDashboardFacturacion
             oQCab_T.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("G", "Nivel2_id"))
             oQCab_T.Where(New TField("B", "Nivel3_id"), OperadoresFiltros.Igual, New TField("G", "Nivel3_id"))
 
-            oQCab_T.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(Format(dFecha, "yyyyMMdd")))
+            oQCab_T.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(dFecha, "yyyyMMdd")))
             oQCab_T.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(Format(dFecha.AddDays(1), "yyyyMMdd")))
             oQCab_T.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Mayor, New TValue(0))
 

@@ -74,11 +74,11 @@ Partial Public Class TDevolucion
             _Query.Selected(New WELVAVEX.AccesoDatos.TField("Detalle_Cantidad"))
             _Query.Selected(New WELVAVEX.AccesoDatos.TField("Detalle_Saldo"))
             _Query.From(New WELVAVEX.AccesoDatos.TFrom("Ticket_Detalle", True))
-            _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Emp_Id")))
-            _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("TipoDoc_Factura")))
-            _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Suc_Factura")))
-            _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Caja_Factura")))
-            _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Factura_Id")))
+            _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Emp_Id")))
+            _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("TipoDoc_Factura")))
+            _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Suc_Factura")))
+            _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Caja_Factura")))
+            _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Factura_Id")))
 
             If Not _Query.Open Then
                 Throw New Exception(_Query.MSG_Error)
@@ -91,11 +91,11 @@ Partial Public Class TDevolucion
                     _Query.Selected(New WELVAVEX.AccesoDatos.TField("Detalle_Cantidad"))
                     _Query.Selected(New WELVAVEX.AccesoDatos.TField("Detalle_Saldo"))
                     _Query.From(New WELVAVEX.AccesoDatos.TFrom("Factura_Detalle", True))
-                    _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Emp_Id")))
-                    _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("TipoDoc_Factura")))
-                    _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Suc_Factura")))
-                    _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Caja_Factura")))
-                    _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pRowDevolucion("Factura_Id")))
+                    _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Emp_Id")))
+                    _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("TipoDoc_Factura")))
+                    _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Suc_Factura")))
+                    _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Caja_Factura")))
+                    _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pRowDevolucion("Factura_Id")))
 
                     If Not _Query.Open Then
                         Throw New Exception(_Query.MSG_Error)
@@ -178,9 +178,9 @@ Partial Public Class TDevolucion
             ' call returns False with the message.
             _Update.SetValue("Orden_Usuario_Anula", New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario_Id))
             _Update.SetValue("Orden_Fec_Anula", New WELVAVEX.AccesoDatos.TValue(_Cols.Fecha))
-            _Update.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pEmp_Id))
-            _Update.Where(New TField("CC_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pCC_Id))
-            _Update.Where(New TField("Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pOrden_Id))
+            _Update.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Update.Where(New TField("CC_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pCC_Id))
+            _Update.Where(New TField("Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pOrden_Id))
 
             If Not _Update.Execute() Then Throw New Exception(_Update.MSG_Error)
 
@@ -196,9 +196,9 @@ Partial Public Class TDevolucion
             End If
 
             _Update.SetValue("Estatus_Id", New WELVAVEX.AccesoDatos.TValue("A"))
-            _Update.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pEmp_Id))
-            _Update.Where(New TField("CC_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pCC_Id))
-            _Update.Where(New TField("Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(pOrden_Id))
+            _Update.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            _Update.Where(New TField("CC_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pCC_Id))
+            _Update.Where(New TField("Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(pOrden_Id))
 
             If Not _Update.Execute() Then Throw New Exception(_Update.MSG_Error)
 
@@ -222,22 +222,22 @@ Partial Public Class TDevolucion
 
                 _Query.Selected(New WELVAVEX.AccesoDatos.TField("Factura_Origen"))
                 _Query.From(New WELVAVEX.AccesoDatos.TFrom("Ticket_Encabezado", True))
-                _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Emp_Id")))
-                _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("TipoDoc_Factura")))
-                _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Suc_Factura")))
-                _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Caja_Factura")))
-                _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Factura_Id")))
+                _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Emp_Id")))
+                _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("TipoDoc_Factura")))
+                _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Suc_Factura")))
+                _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Caja_Factura")))
+                _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Factura_Id")))
                 If Not _Query.Open Then Throw New Exception(_Query.MSG_Error)
 
                 If _Query.RowCount = 0 Then
                     _Query.Clear()
                     _Query.Selected(New WELVAVEX.AccesoDatos.TField("Factura_Origen"))
                     _Query.From(New WELVAVEX.AccesoDatos.TFrom("Factura_Encabezado", True))
-                    _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Emp_Id")))
-                    _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("TipoDoc_Factura")))
-                    _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Suc_Factura")))
-                    _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Caja_Factura")))
-                    _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Factura_Id")))
+                    _Query.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Emp_Id")))
+                    _Query.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("TipoDoc_Factura")))
+                    _Query.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Suc_Factura")))
+                    _Query.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Caja_Factura")))
+                    _Query.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Factura_Id")))
                     If Not _Query.Open Then Throw New Exception(_Query.MSG_Error)
                 End If
 
@@ -258,11 +258,11 @@ Partial Public Class TDevolucion
                         _Query2.Selected(New WELVAVEX.AccesoDatos.TField("CC_Id"))
                         _Query2.Selected(New WELVAVEX.AccesoDatos.TField("Orden_Id"))
                         _Query2.From(New WELVAVEX.AccesoDatos.TFrom("Exp_Factura_Express", True))
-                        _Query2.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Emp_Id")))
-                        _Query2.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("TipoDoc_Factura")))
-                        _Query2.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Suc_Factura")))
-                        _Query2.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Caja_Factura")))
-                        _Query2.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.iEqual, New TValue(_Row("Factura_Id")))
+                        _Query2.Where(New TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Emp_Id")))
+                        _Query2.Where(New TField("TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("TipoDoc_Factura")))
+                        _Query2.Where(New TField("Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Suc_Factura")))
+                        _Query2.Where(New TField("Caja_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Caja_Factura")))
+                        _Query2.Where(New TField("Factura_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Row("Factura_Id")))
                         If Not _Query2.Open Then Throw New Exception(_Query2.MSG_Error)
 
                         ' An invoice with no linked order is left alone. When there are several,

@@ -131,14 +131,14 @@ Partial Public Class TDevolucion
             'tabla principal
             [Structure].From(New TFrom(pTabla, "A", True))
             'condiciones
-            [Structure].Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Emp_Id))
-            [Structure].Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.TipoDoc_id))
-            [Structure].Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Suc_Id))
-            [Structure].Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Caja_Id))
+            [Structure].Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            [Structure].Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            [Structure].Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            [Structure].Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
             ' Every key part is required. Factura_Id alone can repeat across companies, branches,
             ' registers or document types, so dropping any condition could mix rows from other
             ' sales.
-            [Structure].Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Factura_Id))
+            [Structure].Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             ' Open returning False means the query itself failed. That case is kept apart from a
             ' query that ran but found nothing, which is handled below.
             If [Structure].Open() Then
@@ -218,11 +218,11 @@ Partial Public Class TDevolucion
             'tabla principal
             Table.From(New TFrom(pTabla, "A", True))
             'condiciones
-            Table.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Emp_Id))
-            Table.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.TipoDoc_id))
-            Table.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Suc_Id))
-            Table.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Caja_Id))
-            Table.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual_A_, New TValue(_Cols.Factura_Id))
+            Table.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Table.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            Table.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Table.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            Table.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             ' There is no row-count check here. When the sale has no lines, Detalle still receives
             ' a DataSet holding an empty table.
             If Table.Open() Then

@@ -20,7 +20,7 @@ Partial Public Class TDevolucion
             ' The return is tied to its document through the full key, with Devolucion_Id
             ' matched against the header's Factura_Id, so Factura_Clase comes from that
             ' header.
-            Dim _Join_ As New TJoin(TTipoJoin.Inner_Join, "Ticket_Encabezado", "TE", True)
+            Dim _Join_ As New TJoin(TTipoJoin.Inner, "Ticket_Encabezado", "TE", True)
 
             With _Join_
                 .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TField("TE", "Emp_Id"))
@@ -50,13 +50,13 @@ Partial Public Class TDevolucion
                 .From(_Join_)
                 .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                 ' Only returns with document type 3 or 5 are searched, in both passes.
-                .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
+                .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("FA", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
                 .Where(New TField("FA", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
                 .Where(New TField("FA", "Devolucion_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
                 ' Only returns with a balance still open (Devolucion_Saldo other than 0) and
                 ' not refunded in cash (Devolucion_Efectivo of 0) count as usable credit.
-                .Where(New TField("FA", "Devolucion_Saldo"), OperadoresFiltros.Desigual, New TValue(0))
+                .Where(New TField("FA", "Devolucion_Saldo"), OperadoresFiltros.Diferente, New TValue(0))
                 .Where(New TField("FA", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
                 If .Open Then
                     If .RowCount > 0 Then
@@ -70,7 +70,7 @@ Partial Public Class TDevolucion
                     Else
                         ' No receipt matched, so the same filters are tried against invoice
                         ' headers. The receipt match always wins when both exist.
-                        Dim _Join_2 As New TJoin(TTipoJoin.Inner_Join, "Factura_Encabezado", "FE", True)
+                        Dim _Join_2 As New TJoin(TTipoJoin.Inner, "Factura_Encabezado", "FE", True)
 
                         With _Join_2
                             .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TField("FE", "Emp_Id"))
@@ -100,11 +100,11 @@ Partial Public Class TDevolucion
                             .From(New TFrom("Factura_Devolucion", "FA", True))
                             .From(_Join_2)
                             .Where(New TField("FA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-                            .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.In_, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
+                            .Where(New TField("FA", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                             .Where(New TField("FA", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
                             .Where(New TField("FA", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_id))
                             .Where(New TField("FA", "Devolucion_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
-                            .Where(New TField("FA", "Devolucion_Saldo"), OperadoresFiltros.Desigual, New TValue(0))
+                            .Where(New TField("FA", "Devolucion_Saldo"), OperadoresFiltros.Diferente, New TValue(0))
                             .Where(New TField("FA", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
                             If .Open Then
                                 If .RowCount > 0 Then
@@ -160,14 +160,14 @@ Partial Public Class TDevolucion
             '-------------------------------------------------------------------------------
             ' PV_Servicio
             '-------------------------------------------------------------------------------
-            Dim _Join As New TJoin(TTipoJoin.Inner_Join, "PV_Servicio", "PVS", True)
+            Dim _Join As New TJoin(TTipoJoin.Inner, "PV_Servicio", "PVS", True)
             With _Join
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("PVS", "Emp_Id"))
                 .Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TField("PVS", "Servicio_Id"))
             End With
             ' This is a left join, so services with no tax row are still listed. A service
             ' with several tax rows appears once per row.
-            Dim _Join2 As New TJoin(TTipoJoin.Left_Join, "PV_Servicio_Impuesto", "PVSI", True)
+            Dim _Join2 As New TJoin(TTipoJoin.Left, "PV_Servicio_Impuesto", "PVSI", True)
             With _Join2
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("PVSI", "Emp_Id"))
                 .Where(New TField("A", "Servicio_Id"), OperadoresFiltros.Igual, New TField("PVSI", "Servicio_Id"))
@@ -198,7 +198,7 @@ Partial Public Class TDevolucion
                 .Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                 .Where(New TField("A", "Factura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
                 ' Lines with a zero total are not reprinted.
-                .Where(New TField("A", "Detalle_Total"), OperadoresFiltros.Desigual, New TValue(0))
+                .Where(New TField("A", "Detalle_Total"), OperadoresFiltros.Diferente, New TValue(0))
                 If .Open Then
                     _RegFactura.Servicios = .Data
                 Else

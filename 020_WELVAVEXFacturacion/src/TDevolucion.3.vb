@@ -11,7 +11,7 @@ Partial Public Class TDevolucion
         Carga_Impuesto_Reimpresion = True
         Try
             'Carga los impuestos
-            Dim JDImpuesto As New TJoin(TTipoJoin.Derecho, "Impuesto_Sucursal", "ISu", True)
+            Dim JDImpuesto As New TJoin(TTipoJoin.Right, "Impuesto_Sucursal", "ISu", True)
             With JDImpuesto
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("ISu", "Emp_Id"))
                 .Where(New TField("I", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("ISu", "Impuesto_Id"))
@@ -82,7 +82,7 @@ Partial Public Class TDevolucion
                 .GroupBy("Imp", "Impuesto_Id")
             End With
 
-            Dim JFactDetIpm As New TJoin(TTipoJoin.Izquierdo, QueryFactDetIpm, "FDI")
+            Dim JFactDetIpm As New TJoin(TTipoJoin.Left, QueryFactDetIpm, "FDI")
             With JFactDetIpm
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("FDI", "Emp_Id"))
                 .Where(New TField("I", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("FDI", "Impuesto_Id"))
@@ -129,7 +129,7 @@ Partial Public Class TDevolucion
             Dim QTotal As New TQuery(_Transaccion.Conexion)
             Dim Exonerado As Double = 0
 
-            Dim JFact As New TJoin(TTipoJoin.Derecho, pTabla & "_Detalle", "B", True)
+            Dim JFact As New TJoin(TTipoJoin.Right, pTabla & "_Detalle", "B", True)
             With JFact
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
@@ -189,7 +189,7 @@ Partial Public Class TDevolucion
             End With
             ' One tax can give several rows here when its rates or exemptions differ, so the join
             ' can repeat a branch tax.
-            Dim Join As New TJoin(TTipoJoin.Izquierdo, QFactDetImp, "B")
+            Dim Join As New TJoin(TTipoJoin.Left, QFactDetImp, "B")
             Join.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
 
             With Query

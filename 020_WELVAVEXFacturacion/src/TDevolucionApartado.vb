@@ -1766,7 +1766,7 @@ Public Class TDevolucionApartado
             ' pFactura_id is matched against Devolucion_Id, and only returns with a Saldo
             ' above 0 qualify. A fully used return therefore gives False with "No hay datos".
             _sql.Where(New TField("A", "Devolucion_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
-            _sql.Where(New TField("A", "Devolucion_Saldo"), OperadoresFiltros.Mayor_que, New TValue(0))
+            _sql.Where(New TField("A", "Devolucion_Saldo"), OperadoresFiltros.Mayor, New TValue(0))
 
 
             If _sql.Open Then

@@ -56,22 +56,22 @@ Public Class TEnvioCorreo
             End If
 
 
-            Dim vTable As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "B", True)
+            Dim vTable As New TJoin(TTipoJoin.Left, "Sucursal", "B", True)
             vTable.Where(New TField("A", "Emp_Id"), New TField("B", "Emp_Id"))
             vTable.Where(New TField("A", "Suc_Id"), New TField("B", "Suc_Id"))
 
-            Dim vTableCadena As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
+            Dim vTableCadena As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
             vTableCadena.Where(New TField("B", "Emp_Id"), New TField("C", "Emp_Id"))
             vTableCadena.Where(New TField("B", "Cadena_Id"), New TField("C", "Cadena_Id"))
 
             ' Aliases B and C are reused in both branches, so the C columns selected below resolve
             ' to whichever join pair gets added. Only one pair is added per run.
-            Dim vTableMarca As New TJoin(TTipoJoin.LeftJoin, "Marca_Comercial_x_Sucursal", "B", True)
+            Dim vTableMarca As New TJoin(TTipoJoin.Left, "Marca_Comercial_x_Sucursal", "B", True)
             vTableMarca.Where(New TField("A", "Suc_Id"), New TField("B", "Suc_Id"))
             ' Only the principal brand of the branch is joined. A branch with more than one
             ' principal brand would return one row per brand.
             vTableMarca.Where(New TField("B", "Marca_Principal"), New TValue(True))
-            Dim vTableMarcaLogo As New TJoin(TTipoJoin.LeftJoin, "Marca_Comercial", "C", True)
+            Dim vTableMarcaLogo As New TJoin(TTipoJoin.Left, "Marca_Comercial", "C", True)
             vTableMarcaLogo.Where(New TField("B", "Marca_Comercial_Id"), New TField("C", "Marca_Comercial_Id"))
 
             Dim miSQL As New TQuery(Me._Transaccion.Conexion)
@@ -690,7 +690,7 @@ Public Class TEnvioCorreo
             Dim miSQL As New TUpdate(Me._Transaccion.Conexion)
             miSQL.Table = "PV_Cola_Envio_Correo"
             ' The increment is evaluated in the database on the current value.
-            miSQL.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.Sumar, New TValue(1)))
+            miSQL.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.Suma, New TValue(1)))
             miSQL.SetValue("Cola_MSG_Error", New TValue(pRow.MensajeError))
             miSQL.SetValue("Cola_Ultimo_Envio", New TGetDate)
             miSQL.Where(New TField("Consecutivo"), New TValue(pRow.Id))

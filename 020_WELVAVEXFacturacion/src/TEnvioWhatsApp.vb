@@ -67,22 +67,22 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
                 Return False
             End If
 
-            Dim JoinSucursal As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Sucursal", "B", True)
-            JoinSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opEqual, New TField("B", "Emp_Id"))
-            JoinSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
+            Dim JoinSucursal As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Sucursal", "B", True)
+            JoinSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            JoinSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            Dim JoinCadena As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Cadena", "C", True)
-            JoinCadena.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opEqual, New TField("C", "Emp_Id"))
-            JoinCadena.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.opEqual, New TField("C", "Cadena_Id"))
+            Dim JoinCadena As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Cadena", "C", True)
+            JoinCadena.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            JoinCadena.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
 
             ' Aliases B and C are reused for different tables. Only one pair of joins is added per
             ' branch, so they do not clash.
-            Dim JoinSucursalMarcas As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Marca_Comercial_x_Sucursal", "B", True)
-            JoinSucursalMarcas.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opEqual, New TField("B", "Suc_Id"))
-            JoinSucursalMarcas.Where(New TField("B", "Marca_Principal"), OperadoresFiltros.opEqual, New TValue(True))
+            Dim JoinSucursalMarcas As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Marca_Comercial_x_Sucursal", "B", True)
+            JoinSucursalMarcas.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            JoinSucursalMarcas.Where(New TField("B", "Marca_Principal"), OperadoresFiltros.Igual, New TValue(True))
 
-            Dim JoinMarcas As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.InnerJoin, "Marca_Comercial", "C", True)
-            JoinMarcas.Where(New TField("B", "Marca_Comercial_Id"), OperadoresFiltros.opEqual, New TField("C", "Marca_Comercial_Id"))
+            Dim JoinMarcas As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Marca_Comercial", "C", True)
+            JoinMarcas.Where(New TField("B", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("C", "Marca_Comercial_Id"))
 
             Dim Query As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
 
@@ -120,8 +120,8 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             ' A row is retried only while Cola_Intento is below NumMaxIntentos. It is never
             ' deleted here after the limit; it simply stops being selected.
-            Query.Where(New TField("A", "Cola_Intento"), OperadoresFiltros.opLess, New TValue(NumMaxIntentos))
-            Query.Where(New TField("A", "FacturaTipo_id"), OperadoresFiltros.opEqual, New TValue(2))
+            Query.Where(New TField("A", "Cola_Intento"), OperadoresFiltros.Menor, New TValue(NumMaxIntentos))
+            Query.Where(New TField("A", "FacturaTipo_id"), OperadoresFiltros.Igual, New TValue(2))
             Query.OrdenBy(New TField("Consecutivo"))
 
             If Query.Open Then
@@ -463,12 +463,12 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             Query.Selected(New TField("Count(*) AS Copias"))
             Query.From(New TFrom("PV_Cola_Envio_Correo_Histo", True))
-            Query.Where(New TField("Emp_Id"), OperadoresFiltros.opEqual, New TValue(pRow.pEmp_Id))
-            Query.Where(New TField("Suc_Id"), OperadoresFiltros.opEqual, New TValue(pRow.pSuc_Id))
-            Query.Where(New TField("Caja_Id"), OperadoresFiltros.opEqual, New TValue(pRow.pCaja_Id))
-            Query.Where(New TField("Factura_Id"), OperadoresFiltros.opEqual, New TValue(pRow.pFactura_Id))
-            Query.Where(New TField("TipoDoc_Id"), OperadoresFiltros.opEqual, New TValue(pRow.pTipoDoc_Id))
-            Query.Where(New TField("FacturaTipo_ID"), OperadoresFiltros.opEqual, New TValue(pRow.pFactura_Tipo))
+            Query.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pRow.pEmp_Id))
+            Query.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow.pSuc_Id))
+            Query.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(pRow.pCaja_Id))
+            Query.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(pRow.pFactura_Id))
+            Query.Where(New TField("TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pRow.pTipoDoc_Id))
+            Query.Where(New TField("FacturaTipo_ID"), OperadoresFiltros.Igual, New TValue(pRow.pFactura_Tipo))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then
@@ -540,11 +540,11 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
             Update.Table = "PV_Cola_Envio_Correo"
             ' The increment is computed from the stored column, not from the value read at
             ' selection time.
-            Update.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.opSum, New TValue(1)))
+            Update.SetValue("Cola_Intento", New TExpOperation(New TField("Cola_Intento"), OperacionExp.Suma, New TValue(1)))
             Update.SetValue("Cola_MSG_Error", New TValue(pMensaje_Error))
             Update.SetValue("Cola_Ultimo_Envio", New TGetDate)
 
-            Update.Where(New TField("Consecutivo"), OperadoresFiltros.opEqual, New TValue(pRow.Id))
+            Update.Where(New TField("Consecutivo"), OperadoresFiltros.Igual, New TValue(pRow.Id))
 
             If Not Update.Execute Then
                 Throw New Exception(Update.MSG_Error)
@@ -564,7 +564,7 @@ Public Class TEnvioWhatsApp : Inherits WELVAVEX.AccesoTablas.TManagerTable
 
             Delete = New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
 
-            Delete.Where(New TField("Consecutivo"), OperadoresFiltros.opEqual, New TValue(pRow.Id))
+            Delete.Where(New TField("Consecutivo"), OperadoresFiltros.Igual, New TValue(pRow.Id))
 
             Delete.Table = "PV_Cola_Envio_Correo"
 

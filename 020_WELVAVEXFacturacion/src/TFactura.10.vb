@@ -108,15 +108,15 @@ Partial Public Class TFactura
                     .SpName = "Pv_Factura_Rehacer"
                     ' Parameters are passed without names, so this order must follow the
                     ' procedure's parameter list.
-                    .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.TipoDoc_id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Caja_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Factura_Id), TTipoParamSP.Entrada)
-                    .Param(New TValue(pFactura_id_new), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Operacion_id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Cierre_id), TTipoParamSP.Entrada)
-                    .Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Entrada)
+                    .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.TipoDoc_id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Caja_Id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Factura_Id), TTipoParamSP.Input)
+                    .Param(New TValue(pFactura_id_new), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Operacion_id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Cierre_id), TTipoParamSP.Input)
+                    .Param(New TValue(_Cols.Usuario_Id), TTipoParamSP.Input)
                     If .Execute = False Then
                         Throw New Exception(.MSG_Error)
                     End If

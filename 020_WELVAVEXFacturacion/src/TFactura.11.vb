@@ -67,7 +67,7 @@ Partial Public Class TFactura
                 .Where(New TField("A", "Emp_Id"), Filtros.igual, New TValue(Me._Cols.Emp_Id))
                 ' Both halves and EsUltimaEntregaVale restrict TipoDoc_Id to the same set. Change
                 ' them together, or the flag will not match the printed rows.
-                .Where(New TField("A", "TipoDoc_Id"), Filtros.enlista, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), Filtros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), Filtros.igual, New TValue(Me._Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), Filtros.igual, New TValue(Me._Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), Filtros.igual, New TValue(Me._Cols.Factura_Id))
@@ -121,7 +121,7 @@ Partial Public Class TFactura
 
 
                 .Where(New TField("A", "Emp_Id"), Filtros.igual, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "TipoDoc_Id"), Filtros.enlista, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), Filtros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), Filtros.igual, New TValue(Me._Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), Filtros.igual, New TValue(Me._Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), Filtros.igual, New TValue(Me._Cols.Factura_Id))
@@ -175,7 +175,7 @@ Partial Public Class TFactura
                 .From(New TFrom("Factura_Detalle_Pendiente_Entrega", "A", True))
 
                 .Where(New TField("A", "Emp_Id"), Filtros.igual, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "TipoDoc_Id"), Filtros.enlista, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), Filtros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), Filtros.igual, New TValue(Me._Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), Filtros.igual, New TValue(Me._Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), Filtros.igual, New TValue(Me._Cols.Factura_Id))

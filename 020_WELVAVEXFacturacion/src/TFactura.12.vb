@@ -39,7 +39,7 @@ Partial Public Class TFactura
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' Only document types 1 and 4 are looked up. The same set is used for the invoice
                 ' search.
-                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.IsIn, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
@@ -81,7 +81,7 @@ Partial Public Class TFactura
                         .From(_Join)
 
                         .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.IsIn, New TConjunto("1,4"))
+                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                         .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                         .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                         .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))

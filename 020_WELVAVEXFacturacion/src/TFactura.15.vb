@@ -39,7 +39,7 @@ Partial Public Class TFactura
 
             ' The inner join on every key column keeps only documents that have a queue entry, so
             ' documents not in the queue never appear.
-            Dim joinECC As New TJoin(TTipoJoin.INNERJOIN, "FE_Cola_Contingencia", "B", True)
+            Dim joinECC As New TJoin(TTipoJoin.Inner, "FE_Cola_Contingencia", "B", True)
             joinECC.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             joinECC.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             joinECC.Where(New TField("B", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_Id"))
@@ -47,20 +47,20 @@ Partial Public Class TFactura
             joinECC.Where(New TField("B", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
             joinECC.Where(New TField("B", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
 
-            Dim JoinSucursal As New TJoin(TTipoJoin.INNERJOIN, "Sucursal", "S", True)
+            Dim JoinSucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
             JoinSucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             JoinSucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-            Dim JoinCadena As New TJoin(TTipoJoin.INNERJOIN, "Cadena", "CA", True)
+            Dim JoinCadena As New TJoin(TTipoJoin.Inner, "Cadena", "CA", True)
             JoinCadena.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("CA", "Emp_Id"))
             JoinCadena.Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("CA", "Cadena_Id"))
 
-            Dim JoinCaja As New TJoin(TTipoJoin.INNERJOIN, "Caja", "C", True)
+            Dim JoinCaja As New TJoin(TTipoJoin.Inner, "Caja", "C", True)
             JoinCaja.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JoinCaja.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             JoinCaja.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
-            Dim JoinSubDoc_Tipo_Consecutivo As New TJoin(TTipoJoin.INNERJOIN, "Subdocumento_Tipo_Consecutivo", "SD", True)
+            Dim JoinSubDoc_Tipo_Consecutivo As New TJoin(TTipoJoin.Inner, "Subdocumento_Tipo_Consecutivo", "SD", True)
             JoinSubDoc_Tipo_Consecutivo.Where(New TField("A", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TField("SD", "SubDoc_Tipo_Consecutivo"))
 
             ' SQL1 and SQL3 must keep the same column count and order, because their rows are
@@ -100,11 +100,11 @@ Partial Public Class TFactura
             If pParam.EsCedi Then
                 SQL1.Where(New TField("S", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
             End If
-            SQL1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
+            SQL1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
             ' Using "less than the next day" makes the end date inclusive for any time of day. For
             ' example, a FechaHasta of day 10 keeps a record at 23:59 on day 10 and drops anything
             ' from day 11.
-            SQL1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaHasta.AddDays(1)))
+            SQL1.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pParam.FechaHasta.AddDays(1)))
             ' Only these four document types narrow the list. Any other value adds no type filter
             ' and returns every type.
             If pParam.TipoDocumento = TTipoDoc.Facturas_Cash Then
@@ -159,8 +159,8 @@ Partial Public Class TFactura
             If pParam.EsCedi Then
                 SQL3.Where(New TField("S", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
             End If
-            SQL3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-            SQL3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaHasta.AddDays(1)))
+            SQL3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            SQL3.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pParam.FechaHasta.AddDays(1)))
             If pParam.TipoDocumento = TTipoDoc.Facturas_Cash Then
                 SQL3.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.Facturas_Cash))
             Else
@@ -215,7 +215,7 @@ Partial Public Class TFactura
                 .Selected(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Numero", "Cupon"))
                 .Selected(Case_Estado)
                 .From(New TFrom("Factura_Detalle_Promocion_Patrocinador_Cupon", "FDPPC", True))
-                .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Numero"), OperadoresFiltros.Igual__en__el_Conjunto, New TConjuntoString(pCupones))
+                .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Numero"), OperadoresFiltros.En, New TConjuntoString(pCupones))
             End With
             If SQL.Open Then
                 ' An empty result returns False with "No hay datos". A query error also returns

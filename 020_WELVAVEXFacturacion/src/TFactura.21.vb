@@ -208,7 +208,7 @@ Partial Public Class TFactura
                             Insert.Into("Cola_Fecha", New TValue(Now))
                             ' The reserved quantity is the ordered quantity negated. For
                             ' example, Detalle_Pedido 4 becomes -4.
-                            Insert.Into("Cola_Cantidad", New TExpOperation(New TField("Detalle_Pedido"), OperacionExp.Multiplicacion, New TValue(-1)))
+                            Insert.Into("Cola_Cantidad", New TExpOperation(New TField("Detalle_Pedido"), OperacionExp.Mult, New TValue(-1)))
                             Insert.Into("Documento_Tipo", New TValue("EXF"))
                             Insert.Into("Documento_id", New TValue(dr("Factura_Id")))
                             ' This makes the statement an insert-select. It writes one

@@ -29,11 +29,11 @@ Partial Public Class TFactura
 
             ' Parameters are passed by position, so this order must match the stored procedure's
             ' parameter list.
-            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.ParamIN)
-            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.TipoDoc_id), WELVAVEX.AccesoDatos.TTipoParamSP.ParamIN)
-            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id), WELVAVEX.AccesoDatos.TTipoParamSP.ParamIN)
-            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id), WELVAVEX.AccesoDatos.TTipoParamSP.ParamIN)
-            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id), WELVAVEX.AccesoDatos.TTipoParamSP.ParamIN)
+            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.TipoDoc_id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Caja_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Cols.Factura_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
             ' A failed execution is turned into an exception so that every error gets the same
             ' "Facturas en CXC " prefix.
             If Not _Store_Procedure.Execute() Then Throw New Exception(_Store_Procedure.MSG_Error)

@@ -23,7 +23,7 @@ Partial Public Class TFactura
             ' above 0, so every line has a value in exactly one of these two totals. Example:
             ' price 100, quantity 3, tax 0 gives exempt 300 and taxed 0.
             Dim _Total_Exento As New TCase(Nothing, New TValue(0), "Detalle_Total_Exento")
-            _Total_Exento.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.MenorIgual, New TValue(0), New TExpOperation(New TField("A", "Detalle_Precio_Unitario"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad")))
+            _Total_Exento.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.MenorOIgual, New TValue(0), New TExpOperation(New TField("A", "Detalle_Precio_Unitario"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad")))
 
             Dim _Total_Gravado As New TCase(Nothing, New TValue(0), "Detalle_Total_Gravado")
             _Total_Gravado.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.Mayor, New TValue(0), New TExpOperation(New TField("A", "Detalle_Precio_Unitario"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad")))
@@ -36,7 +36,7 @@ Partial Public Class TFactura
             ' tax 13 shows 113. Lines with a tax amount of 0 or less show the bare price.
             Dim PrecioUnitarioIva As New TCase(Nothing, New TValue(0), "DETALLE_PRECIO_UNIT_IVA")
             PrecioUnitarioIva.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.Mayor, New TValue(0), New TExpOperation(New TField("A", "Detalle_Precio_Unitario"), OperacionExp.Suma, New TField("A", "Detalle_Impuesto_Monto")))
-            PrecioUnitarioIva.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.MenorIgual, New TValue(0), New TField("A", "Detalle_Precio_Unitario"))
+            PrecioUnitarioIva.AddWhen(New TField("A", "Detalle_Impuesto_Monto"), OperadoresFiltros.MenorOIgual, New TValue(0), New TField("A", "Detalle_Precio_Unitario"))
 
             Dim TotalGravadoIva As New TCase(Nothing, New TValue(0), "DETALLE_TOTAL_GRAV_IVA")
             ' Only taxed lines (tax amount above 0) get a value here, as (unit price + tax amount)

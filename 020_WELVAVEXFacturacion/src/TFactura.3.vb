@@ -212,12 +212,12 @@ Partial Public Class TFactura
 
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Query.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Contenido_en, New TConjunto(Param.Sucursales))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Param.Sucursales))
 
             ' Dates are compared as short-date text, so FechaDesde and FechaHasta must be in
             ' that same format. Both bounds are inclusive.
-            Query.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, ""), OperadoresFiltros.Mayor_Igual_que, New TValue(Param.FechaDesde))
-            Query.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, ""), OperadoresFiltros.Menor_Igual_que, New TValue(Param.FechaHasta))
+            Query.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, ""), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Query.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, ""), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             ' A TipoDoc of -1 means no single document type was chosen. In that case both
             ' counter invoices and register invoices are included.
@@ -252,10 +252,10 @@ Partial Public Class TFactura
 
             QueryC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             QueryC.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
-            QueryC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Contenido_en, New TConjunto(Param.Sucursales))
+            QueryC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Param.Sucursales))
 
-            QueryC.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, ""), OperadoresFiltros.Mayor_Igual_que, New TValue(Param.FechaDesde))
-            QueryC.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, ""), OperadoresFiltros.Menor_Igual_que, New TValue(Param.FechaHasta))
+            QueryC.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, ""), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            QueryC.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, ""), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             If Param.TipoDoc <> -1 Then
                 QueryC.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(Param.TipoDoc))
@@ -265,7 +265,7 @@ Partial Public Class TFactura
             End If
 
             'Query Union
-            QueryC.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Desc)
+            QueryC.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descendente)
 
             QueryU.AddSql(Query)
             QueryU.AddSql(QueryC)

@@ -21,7 +21,7 @@ Partial Public Class TFactura
             Dim t_descuento As Double = 0
             ' This join is shared by sql_2 and sql. It matches a tax row to its invoice line on
             ' the five invoice keys plus Articulo_Id.
-            Dim Articulos_Exonerados As New TJoin(TTipoJoin.LeftJoin, pTabla & "_Detalle", "B", True)
+            Dim Articulos_Exonerados As New TJoin(TTipoJoin.Left, pTabla & "_Detalle", "B", True)
             With Articulos_Exonerados
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
@@ -82,7 +82,7 @@ Partial Public Class TFactura
                 .GroupBy("", "Impuesto_Porc_Exoneracion")
             End With
 
-            Dim Impuestos_Validos As New TJoin(TTipoJoin.LeftJoin, sql, "B")
+            Dim Impuestos_Validos As New TJoin(TTipoJoin.Left, sql, "B")
             Impuestos_Validos.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("B", "Impuesto_Id"))
 
             With sql_4

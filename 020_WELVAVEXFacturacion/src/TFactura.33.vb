@@ -28,7 +28,7 @@ Partial Public Class TFactura
 
             Dim sumDetalle As New WELVAVEX.AccesoDatos.TSum(New TField("A", "Detalle_Total"), "Servicios")
 
-            Dim JoinImpuesto As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "Impuesto", "Imp")
+            Dim JoinImpuesto As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Impuesto", "Imp")
             With JoinImpuesto
                 .Where(New WELVAVEX.AccesoDatos.TField("Imp", "Emp_Id"),
                      WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("PVSI", "Emp_Id"))
@@ -51,7 +51,7 @@ Partial Public Class TFactura
             End With
 
 
-            Dim JoinSvs As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "PV_Servicio", "PVS")
+            Dim JoinSvs As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "PV_Servicio", "PVS")
             With JoinSvs
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"),
                      WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("PVS", "Emp_Id"))
@@ -61,7 +61,7 @@ Partial Public Class TFactura
 
             ' This is a left join, so a saved service line with no row in PV_Servicio_Impuesto
             ' comes back with null tax columns and uses the saved figures.
-            Dim JoinFuera As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, QTmp, "tmp")
+            Dim JoinFuera As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, QTmp, "tmp")
             With JoinFuera
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"),
                      WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("tmp", "Emp_Id"))

@@ -154,8 +154,8 @@ Partial Public Class TFactura
                 .Where(New TField("A", "Cierre_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
                 ' A zero CC_Id or Orden_Id marks an invoice that is not express, so such rows are
                 ' left out.
-                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Distinto, New TValue(0))
-                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                .Where(New TField("A", "CC_Id"), OperadoresFiltros.Diferente, New TValue(0))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Diferente, New TValue(0))
                 If .Open Then
                     If .RowCount > 0 Then
                         .Data.TableName = "FacturaExpress"

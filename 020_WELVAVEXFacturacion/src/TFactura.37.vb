@@ -68,25 +68,25 @@ Partial Public Class TFactura
         pQuery.From(New TFrom(pTablaDetalle, "A", True))
         pQuery.From(New TFrom("Articulo_x_Sucursal", "C", True))
 
-        pQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-        pQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-        pQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-        pQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-        pQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+        pQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        pQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+        pQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        pQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+        pQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
         'Relación de las Tablas
-        pQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        pQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        pQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        pQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
         ' The stock record is matched on company, branch and article, so the costs returned are
         ' those of the invoice's own branch.
-        pQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        pQuery.Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        pQuery.Where(New TField("C", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        pQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        pQuery.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        pQuery.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
         ' Keeps only lines whose quantity exceeds Detalle_Saldo. With quantity 5 and saldo 3 the
         ' line is listed; with saldo 5 it is dropped.
-        pQuery.Where(New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp._Resta, New TField("A", "Detalle_Saldo")), OperadoresFiltros._Mayor, New TValue(0))
+        pQuery.Where(New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Resta, New TField("A", "Detalle_Saldo")), OperadoresFiltros.Mayor, New TValue(0))
     End Sub
     ''' <summary>
     ''' Returns True when the number is already taken by a ticket header or an invoice header with
@@ -99,11 +99,11 @@ Partial Public Class TFactura
 
             tQuery.Selected(New TField("A", "Emp_Id"))
             tQuery.From(New TFrom("Ticket_Encabezado", "A", True))
-            tQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            tQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            tQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            tQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            tQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(pNuevaFactura_id))
+            tQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            tQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            tQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            tQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            tQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pNuevaFactura_id))
 
             If tQuery.Open = True Then
                 ' Invoice headers are searched only when no ticket uses the number.
@@ -112,11 +112,11 @@ Partial Public Class TFactura
                     tQuery.Clear()
                     tQuery.Selected(New TField("A", "Emp_Id"))
                     tQuery.From(New TFrom("Factura_Encabezado", "A", True))
-                    tQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                    tQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-                    tQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                    tQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                    tQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(pNuevaFactura_id))
+                    tQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    tQuery.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                    tQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    tQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    tQuery.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pNuevaFactura_id))
                     If tQuery.Open() = True Then
                         Return tQuery.RowCount > 0
                     Else
@@ -155,13 +155,13 @@ Partial Public Class TFactura
                 Dim tNuevoId As Integer = DetalleMaximoPendiente(CInt(tRow("Emp_Id")), CInt(tRow("Suc_Id")), CInt(tRow("Caja_Id")), CLng(tRow("Factura_Id")))
                 tUpdate.Clear()
                 tUpdate.Table = "Factura_Detalle_Pendiente_Entrega"
-                tUpdate.SetValue("Detalle_Cantidad", New TExpOperation(New TField("Detalle_Cantidad"), OperacionExp._Suma, New TValue(tRow("Detalle_Cantidad"))))
-                tUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(tRow("Emp_Id")))
-                tUpdate.Where(New TField("TipoDoc_id"), OperadoresFiltros._Igual, New TValue(tRow("TipoDoc_id")))
-                tUpdate.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(tRow("Suc_Id")))
-                tUpdate.Where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(tRow("Caja_Id")))
-                tUpdate.Where(New TField("Factura_Id"), OperadoresFiltros._Igual, New TValue(tRow("Factura_Id")))
-                tUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(tRow("Articulo_Id")))
+                tUpdate.SetValue("Detalle_Cantidad", New TExpOperation(New TField("Detalle_Cantidad"), OperacionExp.Suma, New TValue(tRow("Detalle_Cantidad"))))
+                tUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(tRow("Emp_Id")))
+                tUpdate.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(tRow("TipoDoc_id")))
+                tUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(tRow("Suc_Id")))
+                tUpdate.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(tRow("Caja_Id")))
+                tUpdate.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(tRow("Factura_Id")))
+                tUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(tRow("Articulo_Id")))
                 If tUpdate.Execute() Then
                     ' No record matched, so the voucher quantity starts a new one with nothing
                     ' delivered and nothing set for home delivery.
@@ -207,13 +207,13 @@ Partial Public Class TFactura
                 Dim tNuevoId As Integer = DetalleMaximoPendiente(CInt(tRow("Emp_Id")), CInt(tRow("Suc_Id")), CInt(tRow("Caja_Id")), CLng(tRow("Factura_Id")))
                 tUpdate.Clear()
                 tUpdate.Table = "Factura_Detalle_Pendiente_Entrega"
-                tUpdate.SetValue("Detalle_Domicilio", New TExpOperation(New TField("Detalle_Domicilio"), OperacionExp._Suma, New TValue(tRow("Detalle_Cantidad"))))
-                tUpdate.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(tRow("Emp_Id")))
-                tUpdate.Where(New TField("TipoDoc_id"), OperadoresFiltros._Igual, New TValue(tRow("TipoDoc_id")))
-                tUpdate.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(tRow("Suc_Id")))
-                tUpdate.Where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(tRow("Caja_Id")))
-                tUpdate.Where(New TField("Factura_Id"), OperadoresFiltros._Igual, New TValue(tRow("Factura_Id")))
-                tUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros._Igual, New TValue(tRow("Articulo_Id")))
+                tUpdate.SetValue("Detalle_Domicilio", New TExpOperation(New TField("Detalle_Domicilio"), OperacionExp.Suma, New TValue(tRow("Detalle_Cantidad"))))
+                tUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(tRow("Emp_Id")))
+                tUpdate.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(tRow("TipoDoc_id")))
+                tUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(tRow("Suc_Id")))
+                tUpdate.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(tRow("Caja_Id")))
+                tUpdate.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(tRow("Factura_Id")))
+                tUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(tRow("Articulo_Id")))
                 If tUpdate.Execute() Then
                     If tUpdate.RowAfected = 0 Then
                         tInsert.Clear()

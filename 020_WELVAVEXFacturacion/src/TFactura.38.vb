@@ -16,7 +16,7 @@ Partial Public Class TFactura
             .Selected(New Ld.AccesoDatos.TMax(New TField("A", "Detalle_Id"), "Maximo"))
             .From(New Ld.AccesoDatos.TFrom("Factura_Detalle_Pendiente_Entrega", "A", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
-            .Where(New TField("TipoDoc_Id"), OperadoresFiltros.Entre, New TConjunto("1,4"))
+            .Where(New TField("TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
             .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
             .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(pCaja_Id))
             .Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
@@ -133,7 +133,7 @@ Partial Public Class TFactura
 
                 ' Top 1 in descending Bitacora_Id order yields only the most recent log entry
                 ' for the invoice.
-                .OrdenBy(New TField("A", "Bitacora_Id"), TipoOrden.Desc)
+                .OrdenBy(New TField("A", "Bitacora_Id"), TipoOrden.Descendente)
 
                 ' When Open succeeds but finds no row, control leaves the With and the
                 ' function returns False without setting _MsgError.

@@ -49,14 +49,14 @@ Partial Public Class TFactura
 
                 .From(New TFrom("Ticket_Detalle_ServExterno", "A", True))
 
-                .where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .where(New TField("A", "TipoDoc_Id"), OperadoresFiltros._Igual, New TValue(TTipoDoc.FACTURA))
-                .where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                .where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
+                .where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.FACTURA))
+                .where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                 ' The link is through Factura_Servicio_Externo holding the current invoice id, not
                 ' through the row's own Factura_Id.
-                .where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
-                .where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
+                .where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             End With
 
             ' Columns and aliases must stay in the same order as Q1 so the two selects line up in
@@ -79,12 +79,12 @@ Partial Public Class TFactura
 
                 .From(New TFrom("Factura_Detalle_ServExterno", "A", True))
 
-                .where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .where(New TField("A", "TipoDoc_Id"), OperadoresFiltros._Igual, New TValue(TTipoDoc.FACTURA))
-                .where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                .where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                .where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
-                .where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
+                .where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.FACTURA))
+                .where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("A", "Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             End With
 
             UNION.AddSql(Q1)
@@ -135,12 +135,12 @@ Partial Public Class TFactura
                 .Table = "Ticket_Detalle_ServExterno"
                 .SetValue("Servicio_Recibo_Estado", New TValue("RE"))
 
-                .where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .where(New TField("TipoDoc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-                .where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                .where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
-                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
+                .where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .where(New TField("TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                .where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
 
                 If .Execute() Then
                     If .RowAfected > 0 Then
@@ -157,12 +157,12 @@ Partial Public Class TFactura
                 .Table = "Factura_Detalle_ServExterno"
                 .SetValue("Servicio_Recibo_Estado", New TValue("RE"))
 
-                .where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                .where(New TField("TipoDoc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-                .where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                .where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
-                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
+                .where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .where(New TField("TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                .where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                .where(New TField("Factura_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+                .where(New TField("Servicio_Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
 
                 ' If no row changes here either, the method ends without an explicit Return, so it
                 ' yields False, the Boolean default.

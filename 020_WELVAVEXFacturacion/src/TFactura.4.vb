@@ -98,7 +98,7 @@ Partial Public Class TFactura
             Else
                 ' The date is compared as a year-month-day string by equality. Param.FechaDesde
                 ' must use that format, and only that single day matches.
-                SQLAux.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaYMD, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                SQLAux.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
             End If
             '--------------------------------
             SQLAux2.Selected(New TField("S", "Suc_Id", "Sucursal"))
@@ -158,13 +158,13 @@ Partial Public Class TFactura
             If Param.TipoFiltro = TParam.Id Then
                 SQLAux2.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
-                SQLAux2.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaYMD, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                SQLAux2.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
             End If
 
             ' SQL accepts ORDER BY only after the last SELECT of a UNION, which is why it is set
             ' only here.
-            SQLAux2.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascending)
-            SQLAux2.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descending)
+            SQLAux2.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
+            SQLAux2.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descendente)
             '------------
             union.AddSql(SQLAux)
             union.AddSql(SQLAux2)
@@ -268,7 +268,7 @@ Partial Public Class TFactura
             SQLAux.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(pCC_Id))
             SQLAux.Where(New TField("A", "Repartidor_id"), OperadoresFiltros.Igual, New TValue(pRepartidor))
             ' The set is passed as literal quoted text, so each code must keep its own quotes.
-            SQLAux.Where(New TField("A", "Estatus_id"), OperadoresFiltros.En_Cojunto, New TConjunto("'F','R'"))
+            SQLAux.Where(New TField("A", "Estatus_id"), OperadoresFiltros.En, New TConjunto("'F','R'"))
 
             If SQLAux.Open Then
                 Me._Eof = SQLAux.RowCount <= 0

@@ -32,12 +32,12 @@ Partial Public Class TFactura
                 .Where(New TField("ASBL", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
                 .Where(New TField("ASBL", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
                 .Where(New TField("ASBL", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(pAutorizador_Id))
-                .Where(New TField("ASBL", "Bitacora_Fecha"), OperadoresFiltros.Mayor_IgualQue, New TValue(pFechaDesde))
+                .Where(New TField("ASBL", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
                 ' The upper bound is exclusive and one day past pFechaHasta, so the whole last day
                 ' is included. For example, a pFechaHasta of the 10th at midnight keeps everything
                 ' before the 11th at 00:00. The same bound is repeated in all three queries and in
                 ' this subquery.
-                .Where(New TField("ASBL", "Bitacora_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pFechaHasta.AddDays(1)))
+                .Where(New TField("ASBL", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(pFechaHasta.AddDays(1)))
                 .Where(New TField("ASBL", "Estado"), OperadoresFiltros.Diferente, New TValue("TE"))
                 .Where(New TField("ASBL", "Servicio_Proceso"), OperadoresFiltros.Igual, New TValue("PAG"))
                 .GroupBy("ASBL", "Emp_Id")
@@ -87,19 +87,19 @@ Partial Public Class TFactura
                 .AddWhen(New TValue("AP"), New TValue("AP"))
             End With
 
-            Dim JoinSucursalTicket As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim JoinSucursalTicket As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With JoinSucursalTicket
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 .Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             End With
 
-            Dim JoinCadenaTicket As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
+            Dim JoinCadenaTicket As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
             With JoinCadenaTicket
                 .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
             End With
 
-            Dim JoinVendedorTicket As New TJoin(TTipoJoin.LeftJoin, "Vendedor", "V", True)
+            Dim JoinVendedorTicket As New TJoin(TTipoJoin.Left, "Vendedor", "V", True)
             With JoinVendedorTicket
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
                 .Where(New TField("TE", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
@@ -108,7 +108,7 @@ Partial Public Class TFactura
             ' This is a LEFT JOIN to the grouped log subquery, so a ticket without a qualifying
             ' log group still appears, with its ASBL columns null. With the "Referencia" filter,
             ' those rows drop out, because that condition sits in WHERE.
-            Dim JoinAutorizadorServicioTicket As New TJoin(TTipoJoin.LeftJoin, SqlTicket, "ASBL")
+            Dim JoinAutorizadorServicioTicket As New TJoin(TTipoJoin.Left, SqlTicket, "ASBL")
             With JoinAutorizadorServicioTicket
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("ASBL", "Emp_Id"))
                 .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("ASBL", "TipoDoc_Id"))
@@ -119,7 +119,7 @@ Partial Public Class TFactura
 
             ' Inner join: only tickets with a detail row for this provider (pAutorizador_Id) are
             ' returned.
-            Dim JoinTicketDetalleServicioExterno As New TJoin(TTipoJoin.InnerJoin, "Ticket_Detalle_ServExterno", "TDSE", True)
+            Dim JoinTicketDetalleServicioExterno As New TJoin(TTipoJoin.Inner, "Ticket_Detalle_ServExterno", "TDSE", True)
             With JoinTicketDetalleServicioExterno
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("TDSE", "Emp_Id"))
                 .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TDSE", "TipoDoc_Id"))
@@ -131,7 +131,7 @@ Partial Public Class TFactura
 
             ' Left join: a ticket is returned with or without a matching Factura_Devolucion row.
             ' The receipt query has no such join.
-            Dim JoinFacturaDevolucion As New TJoin(TTipoJoin.LeftJoin, "Factura_Devolucion", "FD", True)
+            Dim JoinFacturaDevolucion As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD", True)
             With JoinFacturaDevolucion
                 .Where(New TField("TE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
                 .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
@@ -181,8 +181,8 @@ Partial Public Class TFactura
                 ' record.
                 .Where(New TField("TE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.TipoDoc_id))
                 .Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
-                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.Mayor_IgualQue, New TValue(pFechaDesde))
-                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pFechaHasta.AddDays(1)))
+                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pFechaHasta.AddDays(1)))
 
                 ' Only "Referencia" and "Documento" add a filter, and the match is exact and
                 ' case-sensitive. Any other value ignores pNumero and returns the whole range.
@@ -222,19 +222,19 @@ Partial Public Class TFactura
                 .AddWhen(New TValue("AP"), New TValue("AP"))
             End With
 
-            Dim JoinSucursalFactura As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim JoinSucursalFactura As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With JoinSucursalFactura
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             End With
 
-            Dim JoinCadenaFactura As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
+            Dim JoinCadenaFactura As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
             With JoinCadenaFactura
                 .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
             End With
 
-            Dim JoinVendedorFactura As New TJoin(TTipoJoin.LeftJoin, "Vendedor", "V", True)
+            Dim JoinVendedorFactura As New TJoin(TTipoJoin.Left, "Vendedor", "V", True)
             With JoinVendedorFactura
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
                 .Where(New TField("FE", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
@@ -242,7 +242,7 @@ Partial Public Class TFactura
 
             ' The same SqlTicket subquery object is joined in all three queries. Changing its
             ' columns or filters affects every part.
-            Dim JoinAutorizadorServicioFactura As New TJoin(TTipoJoin.LeftJoin, SqlTicket, "ASBL")
+            Dim JoinAutorizadorServicioFactura As New TJoin(TTipoJoin.Left, SqlTicket, "ASBL")
             With JoinAutorizadorServicioFactura
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("ASBL", "Emp_Id"))
                 .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("ASBL", "TipoDoc_Id"))
@@ -252,7 +252,7 @@ Partial Public Class TFactura
             End With
 
             ' Inner join: only invoices with a detail row for this provider are returned.
-            Dim JoinFacturaDetalleServicioExterno As New TJoin(TTipoJoin.InnerJoin, "Factura_Detalle_ServExterno", "FDSE", True)
+            Dim JoinFacturaDetalleServicioExterno As New TJoin(TTipoJoin.Inner, "Factura_Detalle_ServExterno", "FDSE", True)
             With JoinFacturaDetalleServicioExterno
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FDSE", "Emp_Id"))
                 .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FDSE", "TipoDoc_Id"))
@@ -262,7 +262,7 @@ Partial Public Class TFactura
                 .Where(New TField("FDSE", "Autorizador_Id"), OperadoresFiltros.Igual, New TValue(pAutorizador_Id))
             End With
 
-            Dim JoinFacturaDevolucion_ As New TJoin(TTipoJoin.LeftJoin, "Factura_Devolucion", "FD", True)
+            Dim JoinFacturaDevolucion_ As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD", True)
             With JoinFacturaDevolucion_
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
                 .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
@@ -304,8 +304,8 @@ Partial Public Class TFactura
                 .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
                 .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.TipoDoc_id))
                 .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
-                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Mayor_IgualQue, New TValue(pFechaDesde))
-                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pFechaHasta.AddDays(1)))
+                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(pFechaHasta.AddDays(1)))
 
                 Select Case pFiltroBusqueda
                     Case "Referencia"
@@ -329,26 +329,26 @@ Partial Public Class TFactura
                 .AddWhen(New TValue("99"), New TValue("Pendiente de Confirmación"))
             End With
 
-            Dim JoinSucursalRecibo As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim JoinSucursalRecibo As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With JoinSucursalRecibo
                 .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             End With
 
-            Dim JoinCadenaRecibo As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
+            Dim JoinCadenaRecibo As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
             With JoinCadenaRecibo
                 .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("S", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
             End With
 
-            Dim JoinVendedorRecibo As New TJoin(TTipoJoin.LeftJoin, "Vendedor", "V", True)
+            Dim JoinVendedorRecibo As New TJoin(TTipoJoin.Left, "Vendedor", "V", True)
             With JoinVendedorRecibo
                 .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
                 ' For receipts, the seller is looked up through the collector id (Cobrador_id).
                 .Where(New TField("CR", "Cobrador_id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
             End With
 
-            Dim JoinAutorizadorServicioRecibo As New TJoin(TTipoJoin.LeftJoin, SqlTicket, "ASBL")
+            Dim JoinAutorizadorServicioRecibo As New TJoin(TTipoJoin.Left, SqlTicket, "ASBL")
             With JoinAutorizadorServicioRecibo
                 .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("ASBL", "Emp_Id"))
                 ' Receipt Tipo_Id and Recibo_Id line up with the log's TipoDoc_Id and Factura_Id
@@ -361,7 +361,7 @@ Partial Public Class TFactura
 
             ' Inner join: only receipts with an external-service row for this provider are
             ' returned.
-            Dim JoinReciboDetalleServicioExterno As New TJoin(TTipoJoin.InnerJoin, "CxC_Recibo_ServExterno", "CRSE", True)
+            Dim JoinReciboDetalleServicioExterno As New TJoin(TTipoJoin.Inner, "CxC_Recibo_ServExterno", "CRSE", True)
             With JoinReciboDetalleServicioExterno
                 .Where(New TField("CR", "Emp_Id"), OperadoresFiltros.Igual, New TField("CRSE", "Emp_Id"))
                 .Where(New TField("CR", "Suc_Id"), OperadoresFiltros.Igual, New TField("CRSE", "Suc_Id"))
@@ -409,8 +409,8 @@ Partial Public Class TFactura
                 ' Only receipts of type 3 are read, which is one of the two types the log subquery
                 ' keeps.
                 .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
-                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Mayor_IgualQue, New TValue(pFechaDesde))
-                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Menor_Que, New TValue(pFechaHasta.AddDays(1)))
+                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Menor, New TValue(pFechaHasta.AddDays(1)))
 
                 Select Case pFiltroBusqueda
                     Case "Referencia"

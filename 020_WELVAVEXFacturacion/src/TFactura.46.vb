@@ -19,23 +19,23 @@ Partial Public Class TFactura
                 .From(New AccesoDatos.TFrom("Ticket_Detalle_ServExterno", "C", True))
                 ' The company comes from _Cols.Emp_Id, not from a parameter, so _Cols must hold
                 ' the company before this call.
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pAutorizador_Id))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pCadena_Id))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pAutorizador_Id))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pCadena_Id))
                 ' A joins B on company and chain, so every branch of the chain is counted except
                 ' branch 0.
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Emp_Id"))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Cadena_Id"))
-                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Emp_Id"))
-                .Where(New AccesoDatos.TField("C", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(1))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Suc_Id"))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Cadena_Id"))
+                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
+                .Where(New AccesoDatos.TField("C", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Suc_Id"))
                 ' In all three subqueries, rows with register 0 or document number 0 are left out.
-                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("C", "Factura_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Factura_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
                 ' Each detail row must carry the same authorizer as the chain row it is matched
                 ' through.
-                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("A", "Autorizador_Id"))
+                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Autorizador_Id"))
             End With
 
             Dim oSql2 As New AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -44,18 +44,18 @@ Partial Public Class TFactura
                 .From(New AccesoDatos.TFrom("Autorizador_Servicio_x_Cadena", "A", True))
                 .From(New AccesoDatos.TFrom("Sucursal", "B", True))
                 .From(New AccesoDatos.TFrom("Factura_Detalle_ServExterno", "C", True))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pAutorizador_Id))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pCadena_Id))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Emp_Id"))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Cadena_Id"))
-                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Emp_Id"))
-                .Where(New AccesoDatos.TField("C", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(1))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Suc_Id"))
-                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("C", "Factura_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("A", "Autorizador_Id"))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pAutorizador_Id))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pCadena_Id))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Cadena_Id"))
+                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
+                .Where(New AccesoDatos.TField("C", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Suc_Id"))
+                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Factura_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Autorizador_Id"))
             End With
 
             Dim oSql3 As New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
@@ -64,20 +64,20 @@ Partial Public Class TFactura
                 .From(New AccesoDatos.TFrom("Autorizador_Servicio_x_Cadena", "A", True))
                 .From(New AccesoDatos.TFrom("Sucursal", "B", True))
                 .From(New AccesoDatos.TFrom("CxC_Recibo_ServExterno", "C", True))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pAutorizador_Id))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(pCadena_Id))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Emp_Id"))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Cadena_Id"))
-                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Emp_Id"))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pAutorizador_Id))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(pCadena_Id))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("A", "Cadena_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Cadena_Id"))
+                .Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
                 ' The receipts table is filtered on Tipo_Id, not on TipoDoc_Id as the ticket and
                 ' invoice details are.
-                .Where(New AccesoDatos.TField("C", "Tipo_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(3))
-                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("C", "Suc_Id"))
-                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("C", "Recibo_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("A", "Autorizador_Id"))
+                .Where(New AccesoDatos.TField("C", "Tipo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(3))
+                .Where(New AccesoDatos.TField("B", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Suc_Id"))
+                .Where(New AccesoDatos.TField("C", "Caja_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Recibo_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("C", "Autorizador_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Autorizador_Id"))
             End With
 
             Dim oUni As New WELVAVEX.AccesoDatos.TUnion(_Transaccion.Conexion)
@@ -140,22 +140,22 @@ Partial Public Class TFactura
                 .From(New AccesoDatos.TFrom("Factura_Devolucion", "B", True))
                 ' Company, branch and invoice number come from _Cols, which must be filled before
                 ' the call.
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Factura))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Factura))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
                 ' The register is only required to be non-zero and is not matched to _Cols.
                 ' Returns on any register of this branch with this invoice number are therefore
                 ' listed.
-                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Factura_Id))
-                .Where(New AccesoDatos.TField("A", "Factura_Clase"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(1))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Emp_Id"))
-                .Where(New AccesoDatos.TField("B", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Devolucion))
+                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Factura_Id))
+                .Where(New AccesoDatos.TField("A", "Factura_Clase"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                .Where(New AccesoDatos.TField("B", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Devolucion))
                 ' The return row stores the invoice's branch, register and number in Suc_Factura,
                 ' Caja_Factura and Factura_Id, and all three must match the header.
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Suc_Factura"))
-                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Caja_Factura"))
-                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Factura_Id"))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Factura"))
+                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Caja_Factura"))
+                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Factura_Id"))
             End With
 
             '-------------------------------------------------------------------------------------------
@@ -164,17 +164,17 @@ Partial Public Class TFactura
                 .Selected(New AccesoDatos.TField("B", "Devolucion_Id"))
                 .From(New AccesoDatos.TFrom("Factura_Encabezado", "A", True))
                 .From(New AccesoDatos.TFrom("Factura_Devolucion", "B", True))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Emp_Id))
-                .Where(New AccesoDatos.TField("A", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Factura))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Suc_Id))
-                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.opDiferente, New AccesoDatos.TValue(0))
-                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(_Cols.Factura_Id))
-                .Where(New AccesoDatos.TField("A", "Factura_Clase"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(1))
-                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Emp_Id"))
-                .Where(New AccesoDatos.TField("B", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Devolucion))
-                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Suc_Factura"))
-                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Caja_Factura"))
-                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.opIgual, New AccesoDatos.TField("B", "Factura_Id"))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
+                .Where(New AccesoDatos.TField("A", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Factura))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
+                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Factura_Id))
+                .Where(New AccesoDatos.TField("A", "Factura_Clase"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
+                .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+                .Where(New AccesoDatos.TField("B", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(WELVAVEX.AccesoTablas.TTipoDoc.Devolucion))
+                .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Suc_Factura"))
+                .Where(New AccesoDatos.TField("A", "Caja_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Caja_Factura"))
+                .Where(New AccesoDatos.TField("A", "Factura_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Factura_Id"))
             End With
             ' The two queries look up the same invoice key in different header tables,
             ' Ticket_Encabezado and Factura_Encabezado, against the same Factura_Devolucion rows.

@@ -67,8 +67,8 @@ Partial Public Class TFactura
                 .Where(New TField("TE", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
                 ' The window runs one day from _Cols.Fecha. If Fecha is midnight it covers
                 ' that calendar day; if Fecha is 10:00, it covers 10:00 to 10:00 the next day.
-                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.IMayor, New TValue(_Cols.Fecha))
-                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.IMenor, New TValue(_Cols.Fecha.AddDays(1)))
+                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.Mayor, New TValue(_Cols.Fecha))
+                .Where(New TField("TE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Cols.Fecha.AddDays(1)))
             End With
 
             Dim _Join_FE_FDE As New TJoin(TTipoJoin.Left, "Factura_Detalle", "FDE", True)
@@ -106,8 +106,8 @@ Partial Public Class TFactura
                 .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
                 .Where(New TField("FE", "Operacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Operacion_id))
                 .Where(New TField("FE", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
-                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.IMayor, New TValue(_Cols.Fecha))
-                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.IMenor, New TValue(_Cols.Fecha.AddDays(1)))
+                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Mayor, New TValue(_Cols.Fecha))
+                .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Cols.Fecha.AddDays(1)))
             End With
 
             Dim _Join_CR_CRSE As New TJoin(TTipoJoin.Left, "CxC_Recibo_ServExterno", "CRSE", True)
@@ -139,8 +139,8 @@ Partial Public Class TFactura
                 .Where(New TField("CR", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
                 .Where(New TField("CR", "Operacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Operacion_id))
                 .Where(New TField("CR", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
-                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.IMayor, New TValue(_Cols.Fecha))
-                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.IMenor, New TValue(_Cols.Fecha.AddDays(1)))
+                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Mayor, New TValue(_Cols.Fecha))
+                .Where(New TField("CR", "Recibo_Fecha"), OperadoresFiltros.Menor, New TValue(_Cols.Fecha.AddDays(1)))
                 .Where(New TField("CR", "Recibo_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             End With
 

@@ -61,7 +61,7 @@ Partial Public Class TFactura
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Numerico Then
                 Sql_Fact.Where(New TField("A", "Factura_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Fecha Then
-                Sql_Fact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                Sql_Fact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                 ' The upper bound is exclusive and one day past FechaHasta, so the whole last day
                 ' is included. For example, with FechaHasta at 00:00 on the 10th, a sale at 18:30
                 ' on the 10th matches because it is before 00:00 on the 11th.
@@ -71,10 +71,10 @@ Partial Public Class TFactura
                 ' either date is at or before that, it counts as unset and the name is searched
                 ' across all dates.
                 If Param.FechaDesde.Date > CDate("1900/01/01") And Param.FechaHasta.Date > CDate("1900/01/01") Then
-                    Sql_Fact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                    Sql_Fact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                     Sql_Fact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MENOR, New TValue(Param.FechaHasta.AddDays(1)))
                 End If
-                Sql_Fact.Where(New TField("A", "Factura_Cliente"), OperadoresFiltros.CONTIENE, New TConjunto(Param.Nombre))
+                Sql_Fact.Where(New TField("A", "Factura_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' This SELECT must list the same columns, in the same order and with the same aliases,
@@ -107,19 +107,19 @@ Partial Public Class TFactura
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Numerico Then
                 Sql_Tick.Where(New TField("A", "Factura_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Fecha Then
-                Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                 Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MENOR, New TValue(Param.FechaHasta.AddDays(1)))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.NumeroPlaca Then
                 If Param.FechaDesde.Date > CDate("1900/01/01") And Param.FechaHasta.Date > CDate("1900/01/01") Then
-                    Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                    Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                     Sql_Tick.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MENOR, New TValue(Param.FechaHasta.AddDays(1)))
                 End If
-                Sql_Tick.Where(New TField("A", "Factura_Cliente"), OperadoresFiltros.CONTIENE, New TConjunto(Param.Nombre))
+                Sql_Tick.Where(New TField("A", "Factura_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             ' The ordering is declared only on the ticket query. It sorts by branch name, then by
             ' highest document number first.
-            Sql_Tick.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.ASC)
-            Sql_Tick.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.DESC)
+            Sql_Tick.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
+            Sql_Tick.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descendente)
 
             Union.AddSql(Sql_Fact)
             Union.AddSql(Sql_Tick)
@@ -181,16 +181,16 @@ Partial Public Class TFactura
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Numerico Then
                 Sql_Fact.Where(New TField("A", "Regalia_Id"), OperadoresFiltros.IGUAL, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Fecha Then
-                Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                 Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MENOR, New TValue(Param.FechaHasta.AddDays(1)))
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.NumeroPlaca Then
                 ' Dates at or before 1900-01-01 count as unset, so only the name condition
                 ' applies.
                 If Param.FechaDesde.Date > CDate("1900/01/01") And Param.FechaHasta.Date > CDate("1900/01/01") Then
-                    Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MAYOR_o_IGUAL, New TValue(Param.FechaDesde))
+                    Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                     Sql_Fact.Where(New TField("A", "Regalia_Fecha"), OperadoresFiltros.MENOR, New TValue(Param.FechaHasta.AddDays(1)))
                 End If
-                Sql_Fact.Where(New TField("A", "Regalia_Cliente"), OperadoresFiltros.CONTIENE, New TConjunto(Param.Nombre))
+                Sql_Fact.Where(New TField("A", "Regalia_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             If Sql_Fact.Open() Then
                 _Eof = (Sql_Fact.RowCount <= 0)

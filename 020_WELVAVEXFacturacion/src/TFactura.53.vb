@@ -62,10 +62,10 @@ Partial Public Class TFactura
                 _sql_Upd_Regalia_Factura.SetValue("Mov_Id", New TValue(_Traslado.Col.Mov_Id))
                 ' The gift header is matched by the invoice's own company, branch and register
                 ' plus _Regalia_Id, not by the destination branch.
-                _sql_Upd_Regalia_Factura.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                _sql_Upd_Regalia_Factura.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                _sql_Upd_Regalia_Factura.Where(New TField("Caja_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_Id))
-                _sql_Upd_Regalia_Factura.Where(New TField("Regalia_Id"), OperadoresFiltros.opIgual, New TValue(_Regalia_Id))
+                _sql_Upd_Regalia_Factura.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                _sql_Upd_Regalia_Factura.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                _sql_Upd_Regalia_Factura.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                _sql_Upd_Regalia_Factura.Where(New TField("Regalia_Id"), OperadoresFiltros.Igual, New TValue(_Regalia_Id))
                 If Not _sql_Upd_Regalia_Factura.Execute Then
                     Throw New Exception(_sql_Upd_Regalia_Factura.MSG_Error)
                 End If

@@ -88,8 +88,8 @@ Partial Public Class TFactura
             End If
             ' The sort is declared only on the ticket query. Both queries are combined by Union,
             ' so they must keep the same columns in the same order.
-            Qry_Tkte.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Asc)
-            Qry_Tkte.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Desc)
+            Qry_Tkte.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
+            Qry_Tkte.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descendente)
 
 
             Union.AddSql(Qry_Fact)

@@ -37,7 +37,7 @@ Partial Public Class TFactura
 
             'facturas...
 
-            Dim JDev As New TJoin(TTipoJoin.Izq, "Factura_Devolucion", "B", True)
+            Dim JDev As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "B", True)
             ' Links each document to its return record through Factura_Id = Devolucion_Id, within
             ' the same company, document type, branch and register.
             With JDev
@@ -50,7 +50,7 @@ Partial Public Class TFactura
 
             ' Left join, so a missing Sucursal row leaves the branch columns empty instead of
             ' dropping the document.
-            Dim JSuc As New TJoin(TTipoJoin.Izq, "Sucursal", "S", True)
+            Dim JSuc As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With JSuc
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
@@ -96,9 +96,9 @@ Partial Public Class TFactura
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' The set is passed as the text "3,5". Keep it the same as in SqlD.
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
                 ' The date cutoff below applies in both modes, so looking up an Id older than the
@@ -108,16 +108,16 @@ Partial Public Class TFactura
                 Else
                     ' Param.FechaDesde is compared as given with the formatted date, so it must
                     ' use the same format.
-                    .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                    .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
                 End If
 
                 ' Both sides go through the same date format, so they compare the same way.
-                .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""), OperadoresFiltros.Mayor, New TDateTOString(New TValue(Fecha), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""))
+                .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Mayor, New TDateTOString(New TValue(Fecha), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""))
 
 
                 ' These filters on B columns need a matching Factura_Devolucion row, so documents
                 ' without one are left out.
-                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
+                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
 
                 ' Keeps only returns whose refund is not in cash.
                 .Where(New TField("B", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
@@ -163,21 +163,21 @@ Partial Public Class TFactura
 
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
+                .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Devolucion) & "," & CStr(TTipoDoc.Nota_Credito)))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
                 If Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 Else
-                    .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                    .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
                 End If
 
-                .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""), OperadoresFiltros.Mayor, New TDateTOString(New TValue(Fecha), WELVAVEX.AccesoDatos.FormatoFechas.FechaInvariante, ""))
+                .Where(New TDateTOString(New TField("A", "Factura_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Mayor, New TDateTOString(New TValue(Fecha), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd, ""))
 
 
-                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.Dentro, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
+                .Where(New TField("B", "TipoDoc_Factura"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc.Factura_Contado) & "," & CStr(TTipoDoc.Factura_Credito)))
 
                 .Where(New TField("B", "Devolucion_Efectivo"), OperadoresFiltros.Igual, New TValue(0))
                 ' Orders by branch name, then by highest Id first.

@@ -54,7 +54,7 @@ Partial Public Class TFactura
                     ' Keeps the line only if a serial row has date plus warranty days before now.
                     ' For example, a serial dated 10 days ago with 30 warranty days ends 20 days
                     ' ahead of now, so it does not satisfy this condition.
-                    Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MenorQue, New TValue(Now))
+                    Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.Menor, New TValue(Now))
                     ' This applies only to the serialized half. Non-serialized lines are never
                     ' filtered by warranty.
                     Qr_Tiquetes.AndExits(Qr_Exists)
@@ -97,7 +97,7 @@ Partial Public Class TFactura
                         Qr_Exists.Where(New TField("E", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
                         Qr_Exists.Where(New TField("E", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
                         Qr_Exists.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
-                        Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MenorQue, New TValue(Now))
+                        Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.Menor, New TValue(Now))
                         Qr_Tiquetes.AndExits(Qr_Exists)
                     End If
 
@@ -217,7 +217,7 @@ Partial Public Class TFactura
                     Qr_Exists.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
                     ' A serial row counts only while its date plus warranty days is earlier than
                     ' the current time.
-                    Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MenorQue, New TValue(Now))
+                    Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.Menor, New TValue(Now))
                     Qr_Tiquetes.AndExits(Qr_Exists)
                 End If
             End If
@@ -253,7 +253,7 @@ Partial Public Class TFactura
                         Qr_Exists.Where(New TField("E", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
                         Qr_Exists.Where(New TField("E", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
                         Qr_Exists.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
-                        Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MenorQue, New TValue(Now))
+                        Qr_Exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.Menor, New TValue(Now))
                         Qr_Tiquetes.AndExits(Qr_Exists)
                     End If
 

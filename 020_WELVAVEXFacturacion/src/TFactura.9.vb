@@ -55,7 +55,7 @@ Partial Public Class TFactura
                     ' A serialized line is kept only while its serial's warranty is still running:
                     ' sale date plus warranty days must be on or after now. A serial sold 10 days
                     ' ago with 30 warranty days passes, but one sold 40 days ago is dropped.
-                    exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorIgual, New TValue(Now()))
+                    exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorOIgual, New TValue(Now()))
                     Query.AndExits(exists)
                 End If
             End If
@@ -89,7 +89,7 @@ Partial Public Class TFactura
                         exists.Where(New TField("E", "Caja_id"), OperadoresFiltros.Igual, New TField("A", "Caja_id"))
                         exists.Where(New TField("E", "Factura_id"), OperadoresFiltros.Igual, New TField("A", "Factura_id"))
                         exists.Where(New TField("E", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
-                        exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorIgual, New TValue(Now()))
+                        exists.Where(New TExpOperation(New TField("E", "Detalle_Fecha"), OperacionExp.Suma, New TField("E", "Detalle_DiasGarantia")), OperadoresFiltros.MayorOIgual, New TValue(Now()))
                         Query.AndExits(exists)
                     End If
 

@@ -224,9 +224,9 @@ Partial Public Class TFactura
 
                         Update_Convenio_Afiliado.Table = "Convenio_Afiliado"
 
-                        Update_Convenio_Afiliado.SetValue("Afiliado_Saldo", New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("Afiliado_Saldo"), WELVAVEX.AccesoDatos.OperacionExp._Mas, New WELVAVEX.AccesoDatos.TValue(row("Convenio_Monto_Copago"))))
+                        Update_Convenio_Afiliado.SetValue("Afiliado_Saldo", New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("Afiliado_Saldo"), WELVAVEX.AccesoDatos.OperacionExp.Suma, New WELVAVEX.AccesoDatos.TValue(row("Convenio_Monto_Copago"))))
 
-                        Update_Convenio_Afiliado.Where(New TField("Convenio_Afiliado_Id"), OperadoresFiltros._IGUAL, New TValue(row("Afiliado_Id_Titular")))
+                        Update_Convenio_Afiliado.Where(New TField("Convenio_Afiliado_Id"), OperadoresFiltros.Igual, New TValue(row("Afiliado_Id_Titular")))
 
                         If Update_Convenio_Afiliado.Execute() = False Then
                             Throw New Exception(Update_Convenio_Afiliado.MSG_Error)

@@ -29,7 +29,7 @@ Partial Public Class TFacturaLinea
                 Dim lstArticulos As String = ""
                 Dim lstSustitutos As String = ""
 
-                Dim Joins_Sustitutos As New TJoin(TTipoJoin.InnerJoin, "Articulo_Sustituto_Detalle", "B", True)
+                Dim Joins_Sustitutos As New TJoin(TTipoJoin.Inner, "Articulo_Sustituto_Detalle", "B", True)
 
                 With Joins_Sustitutos
                     .Where(New TField("A", "Emp_Id"), New TField("B", "Emp_Id"))
@@ -51,7 +51,7 @@ Partial Public Class TFacturaLinea
 
                 ' The first query becomes derived table D: the active groups of this company that
                 ' contain the given article.
-                Dim Joins_Articulos As New TJoin(TTipoJoin.InnerJoin, Consulta_ID_Sustitutos, "D")
+                Dim Joins_Articulos As New TJoin(TTipoJoin.Inner, Consulta_ID_Sustitutos, "D")
 
                 With Joins_Articulos
                     .Where(New TField("C", "Emp_Id"), New TField("D", "Emp_Id"))

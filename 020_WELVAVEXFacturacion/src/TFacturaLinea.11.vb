@@ -97,15 +97,15 @@ Partial Public Class TFacturaLinea
                     ' rule is live only on days inside its date range, and on each such day
                     ' only between its start and end hour. A start hour later than the end
                     ' hour matches no time of day.
-                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
                     ' Picks the weekday flag column. DayOfWeek counts Sunday as 0, so Sunday
                     ' is mapped to 7 and the suffix runs from 1 for Monday to 7 for Sunday. A
                     ' Sunday sale tests Descuento_Dia7. The rule applies only when that day's
                     ' flag is not 0.
-                    objQueryCategoria.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     ' The rule must be assigned to this branch through
                     ' Descuento_Venta_Sucursal; a rule with no row for pAXS.Suc_Id never
@@ -127,7 +127,7 @@ Partial Public Class TFacturaLinea
                     ' Keeps only rules with no exclusion row for this article. Without this
                     ' filter an excluded article would still receive the discount. The same
                     ' filter closes every rule query in both branches.
-                    objQueryCategoria.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryCategoria.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR CATEGORIA
                     objQueryDescClientes.Selected(New TField("D", "Descuento_id"))
@@ -154,11 +154,11 @@ Partial Public Class TFacturaLinea
                     End If
                     objQueryDescClientes.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
                     objQueryDescClientes.Where(New TField("D", "Descuento_Aplica_Pago_Tarjeta"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryDescClientes.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryDescClientes.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -190,7 +190,7 @@ Partial Public Class TFacturaLinea
                     objQueryDescClientes.Where(New TField("T", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryDescClientes.Where(New TField("T", "Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(pForma_Pago_Tarjeta_Id))
 
-                    objQueryDescClientes.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryDescClientes.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR DEPARTAMENTO
                     objQueryDepto.Selected(New TField("D", "Descuento_id"))
@@ -215,11 +215,11 @@ Partial Public Class TFacturaLinea
                     End If
                     objQueryDepto.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
                     objQueryDepto.Where(New TField("D", "Descuento_Aplica_Pago_Tarjeta"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryDepto.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryDepto.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -233,7 +233,7 @@ Partial Public Class TFacturaLinea
                     objQueryDepto.Where(New TField("T", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryDepto.Where(New TField("T", "Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(pForma_Pago_Tarjeta_Id))
 
-                    objQueryDepto.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryDepto.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR PROVEEDOR
                     objQueryProv.Selected(New TField("D", "Descuento_id"))
@@ -263,11 +263,11 @@ Partial Public Class TFacturaLinea
                     End If
                     objQueryProv.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
                     objQueryProv.Where(New TField("D", "Descuento_Aplica_Pago_Tarjeta"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryProv.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryProv.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryProv.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryProv.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -284,7 +284,7 @@ Partial Public Class TFacturaLinea
                     objQueryProv.Where(New TField("T", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryProv.Where(New TField("T", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryProv.Where(New TField("T", "Tarjeta_Id"), OperadoresFiltros.Igual, New TValue(pForma_Pago_Tarjeta_Id))
-                    objQueryProv.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryProv.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
                 Case Else
                     'DESCUENTOS DE PRECIO GLOBAL, POR CATEGORIA, POR DEPTO, POR ARTICULO, POR PROVEEDOR POR ARTICULO
 
@@ -322,11 +322,11 @@ Partial Public Class TFacturaLinea
                     objQueryCategoria.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
                     ' This branch has no Descuento_Aplica_Pago_Tarjeta filter and no card
                     ' tables, so rules are included whatever their card flag.
-                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryCategoria.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryCategoria.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryCategoria.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryCategoria.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -335,7 +335,7 @@ Partial Public Class TFacturaLinea
                     objQueryCategoria.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryCategoria.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryCategoria.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pAXS.Articulo_Id))
-                    objQueryCategoria.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryCategoria.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR CATEGORIA
                     objQueryDescClientes.Selected(New TField("D", "Descuento_id"))
@@ -365,11 +365,11 @@ Partial Public Class TFacturaLinea
                         objQueryDescClientes.Where(New TField("D", "Descuento_Aplica_Express"), OperadoresFiltros.Igual, New TValue(0))
                     End If
                     objQueryDescClientes.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDescClientes.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDescClientes.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryDescClientes.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryDescClientes.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -392,7 +392,7 @@ Partial Public Class TFacturaLinea
                     objQueryDescClientes.WhereOR(True, New TWhere(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TValue(0)), _
                                                                  New TWhere(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TValue(pSubCategoria4_Id)))
 
-                    objQueryDescClientes.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryDescClientes.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR DEPARTAMENTO
                     objQueryDepto.Selected(New TField("D", "Descuento_id"))
@@ -421,11 +421,11 @@ Partial Public Class TFacturaLinea
                         objQueryDepto.Where(New TField("D", "Descuento_Aplica_Express"), OperadoresFiltros.Igual, New TValue(0))
                     End If
                     objQueryDepto.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryDepto.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryDepto.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryDepto.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryDepto.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -434,7 +434,7 @@ Partial Public Class TFacturaLinea
                     objQueryDepto.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryDepto.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryDepto.Where(New TField("A", "Depto_id"), OperadoresFiltros.Igual, New TValue(pDepto_id))
-                    objQueryDepto.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryDepto.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
 
                     'DESCUENTOS POR PROVEEDOR
                     objQueryProv.Selected(New TField("D", "Descuento_id"))
@@ -462,11 +462,11 @@ Partial Public Class TFacturaLinea
                         objQueryProv.Where(New TField("D", "Descuento_Aplica_Express"), OperadoresFiltros.Igual, New TValue(0))
                     End If
                     objQueryProv.Where(New TField("D", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
-                    objQueryProv.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
-                    objQueryProv.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Desigual, New TValue(0))
+                    objQueryProv.Where(New TField("D", "Descuento_Fecha_inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(DateAndTime.Now)))
+                    objQueryProv.Where(New TField("D", "Descuento_Dia" & IIf(DateAndTime.Now.DayOfWeek = DayOfWeek.Sunday, "7", DateAndTime.Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                     objQueryProv.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryProv.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TValue(pAXS.Suc_Id))
@@ -479,7 +479,7 @@ Partial Public Class TFacturaLinea
                     objQueryProv.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
                     objQueryProv.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("D", "Descuento_ID"))
                     objQueryProv.Where(New TField("A", "Prov_id"), OperadoresFiltros.Igual, New TField("AXP", "Prov_id"))
-                    objQueryProv.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.IS_NULL, New TValue(""))
+                    objQueryProv.Where(New TField("DVAE", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
             End Select
 
             ' This check runs after the queries are built but before any is run. The exception
@@ -561,11 +561,11 @@ Partial Public Class TFacturaLinea
             ' and carries the sort; otherwise the supplier query carries it. Either way, only
             ' the final query gets the order.
             If Not IsNothing(objDescuentoMaxCliente) Then
-                objDescuentoMaxCliente.OrdenBy("", "Descuento_Monto", TipoOrden.Desc)
+                objDescuentoMaxCliente.OrdenBy("", "Descuento_Monto", TipoOrden.Descendente)
                 objUnion.AddSql(objQueryProv)
                 objUnion.AddSql(objDescuentoMaxCliente)
             Else
-                objQueryProv.OrdenBy("", "Descuento_Monto", TipoOrden.Desc)
+                objQueryProv.OrdenBy("", "Descuento_Monto", TipoOrden.Descendente)
                 objUnion.AddSql(objQueryProv)
             End If
 

@@ -26,11 +26,11 @@ Partial Public Class TFacturaLinea
             ' The inner joins drop any promotion with no article row or no chain row. A promotion
             ' yields one row per chain row (Cliente_Id) for the article, so the same discount id
             ' can repeat.
-            Dim ArticulosVenta As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Laboratorio_Descuento_Venta_Articulo", "B", True)
-            ArticulosVenta.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.EqualsTo, New TField("B", "Laboratorio_Descuento_Venta_Id"))
+            Dim ArticulosVenta As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Laboratorio_Descuento_Venta_Articulo", "B", True)
+            ArticulosVenta.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("B", "Laboratorio_Descuento_Venta_Id"))
 
-            Dim CadenasVenta As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Laboratorio_Descuento_Venta_Cadena", "C", True)
-            CadenasVenta.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.EqualsTo, New TField("C", "Laboratorio_Descuento_Venta_Id"))
+            Dim CadenasVenta As New TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Laboratorio_Descuento_Venta_Cadena", "C", True)
+            CadenasVenta.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TField("C", "Laboratorio_Descuento_Venta_Id"))
 
             QDescuentos.Selected(New TField("A", "Laboratorio_Descuento_Venta_Id"))
             QDescuentos.Selected(New TField("A", "Laboratorio_Nombre"))
@@ -44,33 +44,33 @@ Partial Public Class TFacturaLinea
             QDescuentos.From(CadenasVenta)
 
 
-            QDescuentos.Where(New TField("B", "Articulo_id"), OperadoresFiltros.EqualsTo, New TValue(pAXS.Articulo_Id))
+            QDescuentos.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pAXS.Articulo_Id))
             ' Style 112 gives yyyymmdd, 8 characters, so text order matches date order and the
             ' time of day is ignored.
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Inicio"), "112", "Laboratorio_Fecha_Inicio", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Inicio", 8))
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Final"), "112", "Laboratorio_Fecha_Final", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Final", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Inicio"), "112", "Laboratorio_Fecha_Inicio", 8), OperadoresFiltros.MenorOIgual, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Inicio", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Fecha_Final"), "112", "Laboratorio_Fecha_Final", 8), OperadoresFiltros.MayorOIgual, New TConvertToString(New TValue(Now), "112", "Laboratorio_Fecha_Final", 8))
             ' Style 108 gives hh:mi:ss, 8 characters, so only the time of day is compared.
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Inicio"), "108", "Laboratorio_Hora_Inicio", 8), OperadoresFiltros.MinorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Inicio", 8))
-            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Final"), "108", "Laboratorio_Hora_Final", 8), OperadoresFiltros.MajorOrEqualThan, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Final", 8))
-            QDescuentos.Where(New TField("A", "Laboratorio_Activo"), OperadoresFiltros.EqualsTo, New TValue(True))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Inicio"), "108", "Laboratorio_Hora_Inicio", 8), OperadoresFiltros.MenorOIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Inicio", 8))
+            QDescuentos.Where(New TConvertToString(New TField("A", "Laboratorio_Hora_Final"), "108", "Laboratorio_Hora_Final", 8), OperadoresFiltros.MayorOIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Laboratorio_Hora_Final", 8))
+            QDescuentos.Where(New TField("A", "Laboratorio_Activo"), OperadoresFiltros.Igual, New TValue(True))
 
             ' Values 1 to 6 select Laboratorio_Dia1 to Laboratorio_Dia6. Any other value,
             ' including 0, 7 or a negative, falls to Laboratorio_Dia7.
             Select Case pDia
                 Case 1
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia1"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia1"), OperadoresFiltros.Igual, New TValue(1))
                 Case 2
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia2"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia2"), OperadoresFiltros.Igual, New TValue(1))
                 Case 3
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia3"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia3"), OperadoresFiltros.Igual, New TValue(1))
                 Case 4
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia4"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia4"), OperadoresFiltros.Igual, New TValue(1))
                 Case 5
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia5"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia5"), OperadoresFiltros.Igual, New TValue(1))
                 Case 6
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia6"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia6"), OperadoresFiltros.Igual, New TValue(1))
                 Case Else
-                    QDescuentos.Where(New TField("A", "Laboratorio_Dia7"), OperadoresFiltros.EqualsTo, New TValue(1))
+                    QDescuentos.Where(New TField("A", "Laboratorio_Dia7"), OperadoresFiltros.Igual, New TValue(1))
             End Select
 
             If QDescuentos.Open Then
@@ -113,9 +113,9 @@ Partial Public Class TFacturaLinea
                         .Clear()
                         .Selected(New TField("A", "Cliente_Id"))
                         .From(New TFrom("Descuento_Venta_Cliente", "A", True))
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.EqualsTo, New TValue(pEmp_Id))
-                        .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.EqualsTo, New TValue(drDesc("Descuento_Id")))
-                        .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.EqualsTo, New TValue(pCliente.Cliente_Id))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                        .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(drDesc("Descuento_Id")))
+                        .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Cliente_Id))
 
 
                         ' A failed open is raised as an exception so the catch records it and the
@@ -134,9 +134,9 @@ Partial Public Class TFacturaLinea
                         .Clear()
                         .Selected(New TField("A", "Tipo_Cliente_Id"))
                         .From(New TFrom("Descuento_Venta_Tipo_Cliente", "A", True))
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.EqualsTo, New TValue(pEmp_Id))
-                        .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.EqualsTo, New TValue(drDesc("Descuento_Id")))
-                        .Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.EqualsTo, New TValue(pCliente.Tipo_Id))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                        .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(drDesc("Descuento_Id")))
+                        .Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Tipo_Id))
 
 
                         If .Open Then
@@ -166,9 +166,9 @@ Partial Public Class TFacturaLinea
                                 .Clear()
                                 .Selected(New TField("A", "Marca_Comercial_Id"))
                                 .From(New TFrom("Descuento_Venta_Marca_Comercial", "A", True))
-                                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.EqualsTo, New TValue(pEmp_Id))
-                                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.EqualsTo, New TValue(drDesc("Descuento_Id")))
-                                .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.EqualsTo, New TValue(pMarcaComercial_Id))
+                                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(drDesc("Descuento_Id")))
+                                .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TValue(pMarcaComercial_Id))
                                 If .Open Then
                                     If .RowCount > 0 Then 'La marca comercial aplica a descuento
                                         dtMarca.ImportRow(drDesc)
@@ -214,9 +214,9 @@ Partial Public Class TFacturaLinea
                         .Clear()
                         .Selected(New TField("A", "Cliente_Id"))
                         .From(New TFrom("Promocion_Cupon_Cliente", "A", True))
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.EqualsTo, New TValue(pEmp_Id))
-                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.EqualsTo, New TValue(drDesc("Promocion_Cupon_Id")))
-                        .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.EqualsTo, New TValue(pCliente.Cliente_Id))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(drDesc("Promocion_Cupon_Id")))
+                        .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Cliente_Id))
 
 
                         If .Open Then
@@ -233,9 +233,9 @@ Partial Public Class TFacturaLinea
                         .Clear()
                         .Selected(New TField("A", "Tipo_Cliente_Id"))
                         .From(New TFrom("Promocion_Cupon_Tipo_Cliente", "A", True))
-                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.EqualsTo, New TValue(pEmp_Id))
-                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.EqualsTo, New TValue(drDesc("Promocion_Cupon_Id")))
-                        .Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.EqualsTo, New TValue(pCliente.Tipo_Id))
+                        .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                        .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TValue(drDesc("Promocion_Cupon_Id")))
+                        .Where(New TField("A", "Tipo_Cliente_Id"), OperadoresFiltros.Igual, New TValue(pCliente.Tipo_Id))
 
 
                         If .Open Then

@@ -46,8 +46,8 @@ Partial Public Class TFacturaLinea
         _Qy.From(New TFrom("Promocion_Patrocinador_Articulo", "A"))
 
         _Qy.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-        _Qy.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Now))
-        _Qy.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
+        _Qy.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+        _Qy.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
 
         _Qy.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
         _Qy.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
@@ -113,7 +113,7 @@ Partial Public Class TFacturaLinea
             _Qy.Where(New TField("R", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             ' Rules are tried in Promocion_Orden order, and the first type that yields a
             ' record ends the search, so later types are not consulted.
-            _Qy.OrdenBy("R", "Promocion_Orden", TipoOrden.Asc)
+            _Qy.OrdenBy("R", "Promocion_Orden", TipoOrden.Ascendente)
 
             If _Qy.Open Then
 
@@ -176,8 +176,8 @@ Partial Public Class TFacturaLinea
         With _Join2
             .Where(New TField("R", "Emp_id"), OperadoresFiltros.Igual, New TField("V", "Emp_id"))
             .Where(New TField("R", "Promocion_ID"), OperadoresFiltros.Igual, New TField("V", "Promocion_ID"))
-            .Where(New TField("R", "Rango_Cantidad"), OperadoresFiltros.MenorIgual, New TValue(pCantidad))
-            .Where(New TField("R", "Rango_Cantidad_Final"), OperadoresFiltros.MayorIgual, New TValue(pCantidad))
+            .Where(New TField("R", "Rango_Cantidad"), OperadoresFiltros.MenorOIgual, New TValue(pCantidad))
+            .Where(New TField("R", "Rango_Cantidad_Final"), OperadoresFiltros.MayorOIgual, New TValue(pCantidad))
         End With
         Dim _Join3 As New TJoin(TTipoJoin.Inner, "Promocion_Volumen_Articulo", "A")
         With _Join3
@@ -207,12 +207,12 @@ Partial Public Class TFacturaLinea
         ' Express promotions are never picked up by this lookup.
         _Qy.Where(New TField("V", "Promocion_Aplica_Express"), OperadoresFiltros.Igual, New TValue(False))
 
-        _Qy.Where(New TField("V", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(Now)))
-        _Qy.Where(New TField("V", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
+        _Qy.Where(New TField("V", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+        _Qy.Where(New TField("V", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
         ' Start and end hours are compared against the current time of day only. A window
         ' whose start is later than its end, such as 22:00 to 02:00, can never match.
-        _Qy.Where(New TField("V", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
-        _Qy.Where(New TField("V", "Promocion_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
+        _Qy.Where(New TField("V", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+        _Qy.Where(New TField("V", "Promocion_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
         ' Sunday is DayOfWeek 0 and maps to Promocion_Dia7, while Monday 1 through Saturday 6
         ' map to Promocion_Dia1 through Promocion_Dia6. The flag for today must be nonzero.
         _Qy.Where(New TField("V", "Promocion_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
@@ -221,7 +221,7 @@ Partial Public Class TFacturaLinea
         ' Ranges are inclusive at both ends, so quantity 5 can match both 1–5 and 5–10.
         ' Sorting by percentage descending makes row 0 the highest percentage that passes the
         ' customer filter, because ImportRow keeps this order.
-        _Qy.OrdenBy(New TField("R", "Rango_Porcentaje"), TipoOrden.Desc)
+        _Qy.OrdenBy(New TField("R", "Rango_Porcentaje"), TipoOrden.Descendente)
 
         If _Qy.Open Then
             If _Qy.RowCount > 0 Then

@@ -17,10 +17,10 @@ Partial Public Class TFacturaLinea
         vQuery.Where(New TField("P", "Promocion_id"), OperadoresFiltros.Mayor, New TValue(0))
         ' Date and time are checked separately, so a promotion from 09:00 to 13:00 over a week
         ' applies between those hours on each day, not across midnight.
-        vQuery.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetDate(Now)))
-        vQuery.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
-        vQuery.Where(New TField("P", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Rutinas.GetTime(Now)))
-        vQuery.Where(New TField("P", "Promocion_Hora_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetTime(Now)))
+        vQuery.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+        vQuery.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+        vQuery.Where(New TField("P", "Promocion_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+        vQuery.Where(New TField("P", "Promocion_Hora_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
         ' DayOfWeek gives 0 for Sunday, so Sunday is sent to the Promocion_Dia7 column and Monday
         ' to Saturday keep 1 to 6. A promotion applies today when that day's column is non-zero.
         vQuery.Where(New TField("P", "Promocion_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
@@ -107,11 +107,11 @@ Partial Public Class TFacturaLinea
         vQuery.Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Mayor, New TValue(0))
         ' Style 112 renders yyyymmdd, 8 characters, so text comparison orders dates correctly and
         ' ignores the time part.
-        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Fecha_Inicio"), "112", "Promocion_Fecha_Inicio", 8), OperadoresFiltros.MenorIgual, New TConvertToString(New TValue(Now), "112", "Promocion_Fecha_Inicio", 8))
-        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Fecha_Final"), "112", "Promocion_Fecha_Final", 8), OperadoresFiltros.MayorIgual, New TConvertToString(New TValue(Now), "112", "Promocion_Fecha_Final", 8))
+        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Fecha_Inicio"), "112", "Promocion_Fecha_Inicio", 8), OperadoresFiltros.MenorOIgual, New TConvertToString(New TValue(Now), "112", "Promocion_Fecha_Inicio", 8))
+        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Fecha_Final"), "112", "Promocion_Fecha_Final", 8), OperadoresFiltros.MayorOIgual, New TConvertToString(New TValue(Now), "112", "Promocion_Fecha_Final", 8))
         ' Style 108 renders hh:mi:ss, so only the time of day is compared.
-        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Hora_Inicio"), "108", "Promocion_Hora_Inicio", 8), OperadoresFiltros.MenorIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Promocion_Hora_Inicio", 8))
-        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Hora_Final"), "108", "Promocion_Hora_Final", 8), OperadoresFiltros.MayorIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Promocion_Hora_Final", 8))
+        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Hora_Inicio"), "108", "Promocion_Hora_Inicio", 8), OperadoresFiltros.MenorOIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Promocion_Hora_Inicio", 8))
+        vQuery.Where(New TConvertToString(New TField("A", "Promocion_Hora_Final"), "108", "Promocion_Hora_Final", 8), OperadoresFiltros.MayorOIgual, New TConvertToString(New TConvertToDatetime(New TValue(Now), "112"), "108", "Promocion_Hora_Final", 8))
         ' Any value other than Monday to Saturday, Sunday included, falls through to
         ' Promocion_Dia7.
         Select Case pDia

@@ -28,21 +28,21 @@ Partial Public Class TFacturaLinea
             Dim SqlJoin3 As Object
             Dim qrySqlMonederoCategoria As New TQuery(_Transaccion.Conexion)
 
-            SqlJoin1 = New TJoin(TTipoJoin.InnerJoin, "Monedero_Plan_Sucursal", "B", True)
+            SqlJoin1 = New TJoin(TTipoJoin.Inner, "Monedero_Plan_Sucursal", "B", True)
             With SqlJoin1
                 .Where(New TField("B", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
                 .Where(New TField("B", "Suc_id"), OperadoresFiltros.igual, New TValue(pSuc_Id))
             End With
 
-            SqlJoin2 = New TJoin(TTipoJoin.FullJoin, "Monedero_Plan_Categorias", "C", True)
+            SqlJoin2 = New TJoin(TTipoJoin.Full, "Monedero_Plan_Categorias", "C", True)
             With SqlJoin2
                 .Where(New TField("C", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("C", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
                 .Where(New TField("C", "Monedero_Id"), OperadoresFiltros.igual, New TValue(pMonedero_Id))
             End With
 
-            SqlJoin3 = New TJoin(TTipoJoin.Joinleft, "Monedero_Plan_Articulo_Excluido", "D", True)
+            SqlJoin3 = New TJoin(TTipoJoin.Left, "Monedero_Plan_Articulo_Excluido", "D", True)
             With SqlJoin3
                 .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TField("D", "Emp_Id"))
                 .Where(New TField("A", "Monedero_id"), OperadoresFiltros.igual, New TField("D", "Monedero_id"))
@@ -59,10 +59,10 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("A", "Monedero_Estado"), OperadoresFiltros.igual, New TValue(True))
                 'se agrega el de Desde ya que se necesita que lo pagado por el Cliente tambien aplique en casos Extraordinarios
                 'Se corrige para que Monedero sea Valido desde la fecha programada en el Plan.
-                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.menor_igual, New TValue(GetDate(Now)))
+                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorOIgual, New TValue(GetDate(Now)))
 
                 ' Both ends of the validity window are inclusive.
-                .Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.mayor_igual, New TValue(GetDate(Now)))
+                .Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(GetDate(Now)))
                 ' Each category level matches when the plan row holds 0 or the item's own id, so 0
                 ' works as "any". For example, a row with Categoria_id 4 and SubCategoria_Id 0
                 ' applies to every subcategory of category 4.
@@ -92,10 +92,10 @@ Partial Public Class TFacturaLinea
                 ' The left join on the excluded-items table with a null check keeps only plans
                 ' where this item is not excluded. An excluded item gets no row, so the result is
                 ' 0.
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.es_null, New TValue(""))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
                 ' Sorted descending so that row 0 is the highest percentage among all matching
                 ' plan rows.
-                .OrdenBy(New TField("C", "Monedero_Porcentaje"), TipoOrden.Descending)
+                .OrdenBy(New TField("C", "Monedero_Porcentaje"), TipoOrden.Descendente)
 
 
             End With
@@ -149,21 +149,21 @@ Partial Public Class TFacturaLinea
             ' article plan has no row.
             Dim porcCat As Double = Determina_Categoria_Porcentaje(pEmp_id, pCategoria_Id, pSuc_id, Monedero, pArt_id, pSubCategoria_Id, pSubCategoria2_Id, pSubCategoria3_Id, pSubCategoria4_Id)   'se optiene el monedero por categoria
 
-            SqlJoin1 = New TJoin(TTipoJoin.InnerJoin, "Monedero_Plan_Sucursal", "B", True)
+            SqlJoin1 = New TJoin(TTipoJoin.Inner, "Monedero_Plan_Sucursal", "B", True)
             With SqlJoin1
                 .Where(New TField("B", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("B", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
                 .Where(New TField("B", "Suc_id"), OperadoresFiltros.igual, New TValue(pSuc_id))
             End With
 
-            SqlJoin2 = New TJoin(TTipoJoin.FullJoin, "Monedero_Plan_Articulos", "C", True)
+            SqlJoin2 = New TJoin(TTipoJoin.Full, "Monedero_Plan_Articulos", "C", True)
             With SqlJoin2
                 .Where(New TField("C", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                 .Where(New TField("C", "Monedero_id"), OperadoresFiltros.igual, New TField("A", "Monedero_id"))
                 .Where(New TField("C", "Articulo_id"), OperadoresFiltros.igual, New TValue(pArt_id))
             End With
 
-            SqlJoin3 = New TJoin(TTipoJoin.Joinleft, "Monedero_Plan_Articulo_Excluido", "D", True)
+            SqlJoin3 = New TJoin(TTipoJoin.Left, "Monedero_Plan_Articulo_Excluido", "D", True)
             With SqlJoin3
                 .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TField("D", "Emp_Id"))
                 .Where(New TField("A", "Monedero_id"), OperadoresFiltros.igual, New TField("D", "Monedero_id"))
@@ -180,11 +180,11 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TValue(pEmp_id))
                 .Where(New TField("A", "Monedero_Estado"), OperadoresFiltros.igual, New TValue(True))
                 .Where(New TField("A", "Monedero_Id"), OperadoresFiltros.igual, New TValue(Monedero))
-                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.menor_igual, New TValue(GetDate(Now)))
-                .Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.mayor_igual, New TValue(GetDate(Now)))
+                .Where(New TField("A", "Monedero_Desde"), OperadoresFiltros.MenorOIgual, New TValue(GetDate(Now)))
+                .Where(New TField("A", "Monedero_Hasta"), OperadoresFiltros.MayorOIgual, New TValue(GetDate(Now)))
                 ' Same exclusion rule as the category lookup, so an excluded item yields no
                 ' article row and falls back to porcCat.
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.es_null, New TValue(""))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(""))
             End With
 
             If qrySqlMonederoCategoria.Open Then
@@ -233,8 +233,8 @@ Partial Public Class TFacturaLinea
                 ' same offer line.
                 .Distinct = True
                 .Selected(New TField("B", "Bonificacion_Cantidad", "Cantidad"))
-                .Selected(New TDateTOString(New TField("B", "Bonificacion_Fecha_Inicio"), FormatoFechas.CodigoFecha_YYYYMMDD_Guion, "Inicio"))
-                .Selected(New TDateTOString(New TField("B", "Bonificacion_Fecha_Fin"), FormatoFechas.CodigoFecha_YYYYMMDD_Guion, "Fin"))
+                .Selected(New TDateTOString(New TField("B", "Bonificacion_Fecha_Inicio"), FormatoFechas.YYYYMMdd, "Inicio"))
+                .Selected(New TDateTOString(New TField("B", "Bonificacion_Fecha_Fin"), FormatoFechas.YYYYMMdd, "Fin"))
                 .Selected(New TField("C", "Articulo_ID", "Id"))
                 .Selected(New TField("D", "Articulo_Nombre", "Nombre"))
                 .Selected(New TField("C", "Detalle_Cantidad_Bonificada", "Bonificación"))
@@ -252,8 +252,8 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.igual, New TValue(pArt_id))
                 ' These are compared against Now including its time of day, so the start and end
                 ' bounds are time-sensitive.
-                .Where(New TField("B", "Bonificacion_Fecha_Inicio"), OperadoresFiltros.menor_igual, New TValue(Now))
-                .Where(New TField("B", "Bonificacion_Fecha_Fin"), OperadoresFiltros.mayor_igual, New TValue(Now))
+                .Where(New TField("B", "Bonificacion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("B", "Bonificacion_Fecha_Fin"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
                 .Where(New TField("C", "Bonificacion_Id"), OperadoresFiltros.igual, New TField("B", "Bonificacion_Id"))
@@ -269,8 +269,8 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("E", "Articulo_Id"), OperadoresFiltros.igual, New TField("C", "Articulo_Id"))
 
                 ' Rows are ordered by required quantity, then by item id.
-                .OrdenBy("B", "Bonificacion_Cantidad", TipoOrden.Ascending)
-                .OrdenBy("C", "Articulo_Id", TipoOrden.Ascending)
+                .OrdenBy("B", "Bonificacion_Cantidad", TipoOrden.Ascendente)
+                .OrdenBy("C", "Articulo_Id", TipoOrden.Ascendente)
             End With
 
             If qrySql.Open Then

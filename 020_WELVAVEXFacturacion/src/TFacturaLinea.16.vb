@@ -30,8 +30,8 @@ Partial Public Class TFacturaLinea
                     Q1.Where(New TField("C", "Emp_Id"), Opera.Igual, New TValue(pEmp_id))
                     ' The time is stripped, so the loyalty program is valid for its whole
                     ' first and last days, both inclusive.
-                    Q1.Where(New TField("C", "CF_Fecha_inicial"), Opera.Menor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
-                    Q1.Where(New TField("C", "CF_Fecha_final"), Opera.Mayor_Igual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                    Q1.Where(New TField("C", "CF_Fecha_inicial"), Opera.MenorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
+                    Q1.Where(New TField("C", "CF_Fecha_final"), Opera.MayorOIgual, New TValue(CDate(Now.ToString("yyyy/MM/dd"))))
                     Q1.Where(New TField("F", "Emp_Id"), Opera.Igual, New TField("C", "Emp_id"))
                     Q1.Where(New TField("F", "CF_id"), Opera.Igual, New TField("C", "CF_id"))
                     Q1.Where(New TField("F", "CF_Tarjeta_Id"), Opera.Igual, New TValue(pTarjeta_Id))
@@ -220,8 +220,8 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("A", "PV_Alerta_Activa"), Opera.Igual, New TValue(True))
                 ' Unlike the loyalty date check, alerts are compared against the full current
                 ' timestamp, time included.
-                .Where(New TField("A", "PV_Alerta_Fecha_Inicio"), Opera.Menor_Igual, New TValue(Now))
-                .Where(New TField("A", "PV_Alerta_Fecha_Final"), Opera.Mayor_Igual, New TValue(Now))
+                .Where(New TField("A", "PV_Alerta_Fecha_Inicio"), Opera.MenorOIgual, New TValue(Now))
+                .Where(New TField("A", "PV_Alerta_Fecha_Final"), Opera.MayorOIgual, New TValue(Now))
                 .Where(New TField("B", "Sucursal_Id"), Opera.Igual, New TValue(pSuc_id))
                 .Where(New TField("B", "PV_Alerta_Id"), Opera.Igual, New TField("A", "PV_Alerta_Id"))
                 .Where(New TField("C", "PV_Alerta_Id"), Opera.Igual, New TField("A", "PV_Alerta_Id"))
@@ -274,16 +274,16 @@ Partial Public Class TFacturaLinea
             ' Date and time are checked separately. A window of 08:00 to 12:00 applies on
             ' every day of the date range, not as one continuous span from the first day to
             ' the last.
-            Q1.Where(New TField("D", "Laboratorio_Fecha_inicio"), Opera.Menor_Igual, New TValue(Rutinas.GetDate(Now)))
-            Q1.Where(New TField("D", "Laboratorio_Fecha_Final"), Opera.Mayor_Igual, New TValue(Rutinas.GetDate(Now)))
-            Q1.Where(New TField("D", "Laboratorio_Hora_Inicio"), Opera.Menor_Igual, New TValue(Rutinas.GetTime(Now)))
-            Q1.Where(New TField("D", "Laboratorio_Hora_Final"), Opera.Mayor_Igual, New TValue(Rutinas.GetTime(Now)))
+            Q1.Where(New TField("D", "Laboratorio_Fecha_inicio"), Opera.MenorOIgual, New TValue(Rutinas.GetDate(Now)))
+            Q1.Where(New TField("D", "Laboratorio_Fecha_Final"), Opera.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
+            Q1.Where(New TField("D", "Laboratorio_Hora_Inicio"), Opera.MenorOIgual, New TValue(Rutinas.GetTime(Now)))
+            Q1.Where(New TField("D", "Laboratorio_Hora_Final"), Opera.MayorOIgual, New TValue(Rutinas.GetTime(Now)))
             ' .NET numbers Sunday as 0, so it is mapped to 7 to pick one of the columns
             ' Laboratorio_Dia1 to Laboratorio_Dia7 with Monday as 1. For example, Wednesday
             ' reads Laboratorio_Dia3 and Sunday reads Laboratorio_Dia7. Any nonzero value
             ' enables the discount on that weekday.
             Q1.Where(
-                New TField("D", CStr("Laboratorio_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), Opera.Distinto,
+                New TField("D", CStr("Laboratorio_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek))), Opera.Diferente,
                 New TValue(0))
             Q1.Where(New TField("A", "Laboratorio_Descuento_Venta_Id"), Opera.Igual,
                      New TField("D", "Laboratorio_Descuento_Venta_Id"))

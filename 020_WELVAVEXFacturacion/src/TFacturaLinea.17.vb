@@ -34,16 +34,16 @@ Partial Public Class TFacturaLinea
             'Sumando los descuentos por aseguradora
             oCon = Me._Transaccion.Conexion
             oQry = New TQuery(oCon)
-            oJoin = New TJoin(TTipoJoin.JLeftJoin, "Aseguradora", "B", True)
-            oJoin.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.opIgual, New TField("B", "Aseguradora_Id"))
+            oJoin = New TJoin(TTipoJoin.Left, "Aseguradora", "B", True)
+            oJoin.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TField("B", "Aseguradora_Id"))
             oQry.Selected(New TField("A", "Aseguradora_Articulo_Descuento"))
             oQry.From(New TFrom("Aseguradora_Articulo", "A", True))
             oQry.From(oJoin)
             ' Filtering on B.Emp_Id drops article rows whose insurer has no match for this
             ' company, so the left join behaves like an inner join here.
-            oQry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-            oQry.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.opIgual, New TValue(pAseguradora_Id))
-            oQry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(pArticulo_Id))
+            oQry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            oQry.Where(New TField("A", "Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(pAseguradora_Id))
+            oQry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             If oQry.Open() Then
                 If oQry.Data.Rows.Count > 0 Then
                     oQry.Data.TableName = "Descuentos"

@@ -40,7 +40,7 @@ Partial Public Class TFacturaLinea
         Query.From(New TFrom("Impuesto_Articulo", "A", True))
         Query.From(New TFrom("Impuesto_Sucursal", "B", True))
         Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-        Query.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Distinto, New TValue(0))
+        Query.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
         Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pArt_id))
         Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
@@ -301,7 +301,7 @@ Partial Public Class TFacturaLinea
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             Query.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
             Query.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
-            Query.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Like, New TConjunto(pArt_Nombre))
+            Query.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pArt_Nombre))
 
             Query.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If Query.Open Then
@@ -368,8 +368,8 @@ Partial Public Class TFacturaLinea
             ' The validity window is inclusive at both ends and is checked against this machine's
             ' clock. Hour and weekday fields are only selected, not filtered, so callers must
             ' apply them.
-            Query.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TValue(Now()))
-            Query.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now())))
+            Query.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+            Query.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now())))
 
             Query.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))

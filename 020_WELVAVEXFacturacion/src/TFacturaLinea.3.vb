@@ -34,22 +34,22 @@ Partial Public Class TFacturaLinea
             vSql.From(New TFrom("Articulo_Info", "A", True))
             vSql.From(New TFrom("Articulo_X_Bodega", "AXB", True))
             vSql.From(New TFrom("Articulo_X_Sucursal", "AXS", True))
-            vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TField("AXB", "Emp_ID"))
-            vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TField("AXB", "Articulo_Id"))
-            vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros._igual, New TField("AXS", "Emp_ID"))
-            vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual, New TField("AXS", "Articulo_Id"))
+            vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_ID"))
+            vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
+            vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("AXS", "Emp_ID"))
+            vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
 
-            vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros._igual, New TField("AxB", "Emp_ID"))
+            vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros.Igual, New TField("AxB", "Emp_ID"))
             ' The branch row must match the warehouse row's branch, so a warehouse from another
             ' branch returns no articles.
-            vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros._igual, New TField("AxB", "Suc_ID"))
-            vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros._igual, New TField("AxB", "Articulo_ID"))
-            vSql.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros._igual, New TValue(True))
-            vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pEmp_id))
-            vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros._igual, New TValue(pSuc_id))
-            vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros._igual, New TValue(pBod_id))
-            vSql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros._like, New TConjunto(pArt_Nombre))
-            vSql.OrdenBy("A", "Articulo_Nombre", TipoOrden._ASC)
+            vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros.Igual, New TField("AxB", "Suc_ID"))
+            vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_ID"))
+            vSql.Where(New TField("AxS", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(True))
+            vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+            vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
+            vSql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pArt_Nombre))
+            vSql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If vSql.Open Then
                 If vSql.RowCount > 0 Then

@@ -26,10 +26,10 @@ Partial Public Class TFacturaLinea
             ' search term can therefore match any of the three, or text that runs across where one
             ' ends and the next begins.
             vSQL.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id + A.Articulo_Codigo_Interno") _
-                           , OperadoresFiltros.iContiene _
+                           , OperadoresFiltros.Parecido _
                            , New TConjunto(pArt_Nombre))
             ' Only items marked Ambas or Solo_Punto_Venta are searched.
-            vSQL.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.In _
+            vSQL.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.En _
                         , New TConjunto("'" + TArticuloVisibilidad.Ambas.ToString() + "','" _
                                         + TArticuloVisibilidad.Solo_Punto_Venta.ToString() + "'"))
 
@@ -55,24 +55,24 @@ Partial Public Class TFacturaLinea
             '----------------------------------------
             '15/07/2015
 
-            Dim vJoin_xAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Sucursal", "AT", True)
+            Dim vJoin_xAlerta As New TJoin(TTipoJoin.Left, "PV_Alerta_Sucursal", "AT", True)
             vJoin_xAlerta.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AT", "PV_Alerta_Id"))
 
 
-            Dim vJoin_xAlertaArts As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Articulo", "AA", True)
+            Dim vJoin_xAlertaArts As New TJoin(TTipoJoin.Left, "PV_Alerta_Articulo", "AA", True)
             vJoin_xAlertaArts.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AA", "PV_Alerta_Id"))
 
-            Dim vJoin_xTipoAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Tipo_Alerta", "TA", True)
+            Dim vJoin_xTipoAlerta As New TJoin(TTipoJoin.Left, "PV_Tipo_Alerta", "TA", True)
             vJoin_xTipoAlerta.Where(New TField("I", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TField("TA", "PV_Tipo_Alerta_Id"))
             vJoin_xTipoAlerta.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
 
-            Dim vJoin_pAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Sucursal", "AT", True)
+            Dim vJoin_pAlerta As New TJoin(TTipoJoin.Left, "PV_Alerta_Sucursal", "AT", True)
             vJoin_pAlerta.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AT", "PV_Alerta_Id"))
 
-            Dim vJoin_pAlertaArts As New TJoin(TTipoJoin.tjLeft, "PV_Alerta_Articulo", "AA", True)
+            Dim vJoin_pAlertaArts As New TJoin(TTipoJoin.Left, "PV_Alerta_Articulo", "AA", True)
             vJoin_pAlertaArts.Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AA", "PV_Alerta_Id"))
 
-            Dim vJoin_pTipoAlerta As New TJoin(TTipoJoin.tjLeft, "PV_Tipo_Alerta", "TA", True)
+            Dim vJoin_pTipoAlerta As New TJoin(TTipoJoin.Left, "PV_Tipo_Alerta", "TA", True)
             vJoin_pTipoAlerta.Where(New TField("I", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TField("TA", "PV_Tipo_Alerta_Id"))
             vJoin_pTipoAlerta.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
 
@@ -86,12 +86,12 @@ Partial Public Class TFacturaLinea
             vSubPrioridad.From(vJoin_pTipoAlerta)
             vSubPrioridad.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             vSubPrioridad.Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
-            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now()))
-            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now()))
+            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+            vSubPrioridad.Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now()))
             vSubPrioridad.Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-            vSubPrioridad.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(vArts))
+            vSubPrioridad.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(vArts))
 
-            Dim vJoinPrioridad As New TJoin(TTipoJoin.tjInner, vSubPrioridad, "P")
+            Dim vJoinPrioridad As New TJoin(TTipoJoin.Inner, vSubPrioridad, "P")
             vJoinPrioridad.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Igual, New TField("P", "Articulo_Id"))
             vJoinPrioridad.Where(New TIsNull(New TField("TA", "PV_Tipo_Alerta_Prioridad"), New TValue("")), OperadoresFiltros.Igual, New TIsNull(New TField("P", "PV_Tipo_Alerta_Prioridad"), New TValue("")))
 
@@ -111,12 +111,12 @@ Partial Public Class TFacturaLinea
             vSubConsultaArts.Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
             ' The alert window includes both its start and its end, checked against the local
             ' clock when the query is built.
-            vSubConsultaArts.Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now()))
-            vSubConsultaArts.Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now()))
+            vSubConsultaArts.Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+            vSubConsultaArts.Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now()))
             vSubConsultaArts.Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-            vSubConsultaArts.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(vArts))
+            vSubConsultaArts.Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(vArts))
 
-            Dim vJoinPropios As New TJoin(TTipoJoin.tjLeft, vSubConsultaArts, "J")
+            Dim vJoinPropios As New TJoin(TTipoJoin.Left, vSubConsultaArts, "J")
             ' J keeps only the lowest alert id per its grouping, so only that alert of K gets J's
             ' item id and priority. The other alerts come back with no item.
             vJoinPropios.Where(New TField("K", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("J", "PV_Alerta_Id"))
@@ -137,29 +137,29 @@ Partial Public Class TFacturaLinea
 
             ' Left join on item id: alert data comes only from an L row that carries that
             ' item's id, and L rows get an item id only through J.
-            Dim vJoinAlerta As New TJoin(TTipoJoin.tjLeft, vSubAlertas, "L")
+            Dim vJoinAlerta As New TJoin(TTipoJoin.Left, vSubAlertas, "L")
             vJoinAlerta.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("L", "Articulo_Id"))
 
 
             '-----------------------------------------
             Dim vDisponible As New TExpOperation(New TField("C", "AxB_Existencia"), OperacionExp.Resta, New TField("C", "AxB_Comprometido"), "Disponible")
 
-            Dim vJoinxSuc As New TJoin(TTipoJoin.tjLeft, "Articulo_X_Sucursal", "B", True)
+            Dim vJoinxSuc As New TJoin(TTipoJoin.Left, "Articulo_X_Sucursal", "B", True)
             vJoinxSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             vJoinxSuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            Dim vJoinxBodA As New TJoin(TTipoJoin.tjLeft, "Articulo_X_Bodega", "C", True)
+            Dim vJoinxBodA As New TJoin(TTipoJoin.Left, "Articulo_X_Bodega", "C", True)
             vJoinxBodA.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             vJoinxBodA.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             vJoinxBodA.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             ' Inner joins: an item is returned only if it has at least one tax row that applies to
             ' sales at this branch.
-            Dim vJoinImpuestoArticulo As New TJoin(TTipoJoin.tjInner, "Impuesto_Articulo", "D", True)
+            Dim vJoinImpuestoArticulo As New TJoin(TTipoJoin.Inner, "Impuesto_Articulo", "D", True)
             vJoinImpuestoArticulo.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             vJoinImpuestoArticulo.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
-            Dim vJoinImpuestoSucursal As New TJoin(TTipoJoin.tjInner, "Impuesto_Sucursal", "E", True)
+            Dim vJoinImpuestoSucursal As New TJoin(TTipoJoin.Inner, "Impuesto_Sucursal", "E", True)
 
             vJoinImpuestoSucursal.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TField("E", "Emp_id"))
             vJoinImpuestoSucursal.Where(New TField("D", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("E", "Impuesto_Id"))
@@ -220,15 +220,15 @@ Partial Public Class TFacturaLinea
                 vSQLComisiones.Where(New TField("D", "Comision_Id"), OperadoresFiltros.Igual, New TField("H", "Comision_Id"))
                 vSQLComisiones.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                 vSQLComisiones.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-                vSQLComisiones.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(vArts))
+                vSQLComisiones.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(vArts))
                 ' Only headers with status "AP" count, and only when now falls within their start
                 ' and end dates, both ends included.
                 vSQLComisiones.Where(New TField("H", "Comision_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
-                vSQLComisiones.Where(New TField("H", "Comision_Fecha_Inicial"), OperadoresFiltros.Menor_o_Igual, New TValue(Now()))
-                vSQLComisiones.Where(New TField("H", "Comision_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now()))
+                vSQLComisiones.Where(New TField("H", "Comision_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now()))
+                vSQLComisiones.Where(New TField("H", "Comision_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now()))
 
 
-                Dim vJoinComision As New TJoin(TTipoJoin.tjLeft, vSQLComisiones, "G")
+                Dim vJoinComision As New TJoin(TTipoJoin.Left, vSQLComisiones, "G")
 
                 vJoinComision.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
                 vJoinComision.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("G", "Suc_id"))
@@ -244,7 +244,7 @@ Partial Public Class TFacturaLinea
             vSQL.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             vSQL.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
             vSQL.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
-            vSQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(vArts))
+            vSQL.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(vArts))
             vSQL.Where(New TField("B", "AxS_Activo_Venta"), OperadoresFiltros.Igual, New TValue(True))
 
 

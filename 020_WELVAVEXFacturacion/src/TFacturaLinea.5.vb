@@ -48,21 +48,21 @@ Partial Public Class TFacturaLinea
       vSql.From(New TFrom("Articulo_X_Bodega", "AXB", True))
       vSql.From(New TFrom("Articulo_X_Sucursal", "AXS", True))
 
-      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("AXB", "Emp_ID"))
-      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("AXB", "Articulo_Id"))
-      vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros.opIgual, New TField("AXS", "Emp_ID"))
-      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("AXS", "Articulo_Id"))
-      vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Emp_ID"))
-      vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Suc_ID"))
-      vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Articulo_ID"))
+      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_ID"))
+      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
+      vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("AXS", "Emp_ID"))
+      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
+      vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros.Igual, New TField("AxB", "Emp_ID"))
+      vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros.Igual, New TField("AxB", "Suc_ID"))
+      vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_ID"))
       ' Only active warehouse rows are listed here; BuscarArticulo has no such filter.
-      vSql.Where(New TField("AxB", "AxB_Activo"), OperadoresFiltros.opIgual, New TValue(True))
+      vSql.Where(New TField("AxB", "AxB_Activo"), OperadoresFiltros.Igual, New TValue(True))
 
-      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-      vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSuc_id))
-      vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.opIgual, New TValue(pBod_id))
-      vSql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.opLike, New TConjunto(pArt_Nombre))
-      vSql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Asc)
+      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+      vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+      vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
+      vSql.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pArt_Nombre))
+      vSql.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
       If vSql.Open() Then
         If vSql.RowCount > 0 Then
@@ -175,18 +175,18 @@ Partial Public Class TFacturaLinea
       vSql.From(New TFrom("Articulo_X_Bodega", "AXB", True))
       vSql.From(New TFrom("Articulo_X_Sucursal", "AXS", True))
 
-      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("AXB", "Emp_ID"))
-      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("AXB", "Articulo_Id"))
-      vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros.opIgual, New TField("AXS", "Emp_ID"))
-      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("AXS", "Articulo_Id"))
-      vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Emp_ID"))
-      vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Suc_ID"))
-      vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros.opIgual, New TField("AxB", "Articulo_ID"))
+      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_ID"))
+      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
+      vSql.Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("AXS", "Emp_ID"))
+      vSql.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
+      vSql.Where(New TField("AxS", "Emp_ID"), OperadoresFiltros.Igual, New TField("AxB", "Emp_ID"))
+      vSql.Where(New TField("AxS", "Suc_ID"), OperadoresFiltros.Igual, New TField("AxB", "Suc_ID"))
+      vSql.Where(New TField("AxS", "Articulo_ID"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_ID"))
 
-      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-      vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSuc_id))
-      vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.opIgual, New TValue(pBod_id))
-      vSql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.opIgual, New TValue(pArt_ID))
+      vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+      vSql.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
+      vSql.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
+      vSql.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(pArt_ID))
 
       If vSql.Open() Then
         If vSql.RowCount > 0 Then
@@ -247,9 +247,9 @@ Partial Public Class TFacturaLinea
         vSql.From(New TFrom("Sucursal", "A", True))
         vSql.From(New TFrom("Articulo_X_Bodega", "AXB", True))
 
-        vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
+        vSql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
         ' The caller's own branch is excluded, so only other branches are listed.
-        vSql.Where(New TField("A", "Suc_id"), OperadoresFiltros.opDiferente, New TValue(pSuc_id))
+        vSql.Where(New TField("A", "Suc_id"), OperadoresFiltros.Diferente, New TValue(pSuc_id))
 
         ' TIPO DE BUSQUEDA
         ' 1 POR CLASE
@@ -257,25 +257,25 @@ Partial Public Class TFacturaLinea
         ' 3 POR SUB_GRUPO GRUPO
 
         If Tipo_Busqueda = 1 Then
-          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel1_Id))
+          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel1_Id))
         ElseIf Tipo_Busqueda = 2 Then
-          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel1_Id))
-          vSql.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel2_Id))
+          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel1_Id))
+          vSql.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel2_Id))
         ElseIf Tipo_Busqueda = 3 Then
-          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel1_Id))
-          vSql.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel2_Id))
-          vSql.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.opIgual, New TValue(vSuc.Col.Nivel3_Id))
+          vSql.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel1_Id))
+          vSql.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel2_Id))
+          vSql.Where(New TField("A", "Nivel3_id"), OperadoresFiltros.Igual, New TValue(vSuc.Col.Nivel3_Id))
         End If
 
-        vSql.Where(New TField("AxB", "Emp_ID"), OperadoresFiltros.opIgual, New TField("A", "Emp_ID"))
-        vSql.Where(New TField("AxB", "Suc_ID"), OperadoresFiltros.opIgual, New TField("A", "Suc_ID"))
+        vSql.Where(New TField("AxB", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+        vSql.Where(New TField("AxB", "Suc_ID"), OperadoresFiltros.Igual, New TField("A", "Suc_ID"))
         ' Warehouse rows with Bodega_ID 0 or less are left out.
-        vSql.Where(New TField("AxB", "Bodega_ID"), OperadoresFiltros.opMayor, New TValue(0))
-        vSql.Where(New TField("AxB", "Articulo_ID"), OperadoresFiltros.opIgual, New TValue(pArt_ID))
+        vSql.Where(New TField("AxB", "Bodega_ID"), OperadoresFiltros.Mayor, New TValue(0))
+        vSql.Where(New TField("AxB", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(pArt_ID))
 
         ' Sorted by branch name, then warehouse, so one branch's warehouses appear together.
-        vSql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Asc)
-        vSql.OrdenBy(New TField("AxB", "Bodega_ID"), TipoOrden.Asc)
+        vSql.OrdenBy(New TField("A", "Suc_Nombre"), TipoOrden.Ascendente)
+        vSql.OrdenBy(New TField("AxB", "Bodega_ID"), TipoOrden.Ascendente)
 
       If vSql.Open() Then
         ' Clear runs before the add, so Tables(0) holds this result.

@@ -37,7 +37,7 @@ Partial Public Class TFacturaLinea
 			Dim QParam As New TQuery(_Transaccion.Conexion)
 			QParam.Selected(New TField("Parametro_Valor"))
 			QParam.From(New TFrom("Parametro_Generales", True))
-			QParam.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Como, New TField("Nivel"))
+			QParam.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Parecido, New TField("Nivel"))
 
 			If QCadena.Open Then
 				If QCadena.RowCount > 0 Then
@@ -182,7 +182,7 @@ Partial Public Class TFacturaLinea
 		Qry.Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
 		' The end date is compared with today's date, so the promotion holds all of its last day.
 		Qry.Where(New TField("P", "Promocion_Fecha_Inicio"), OperadoresFiltros.Menor, New TValue(Now))
-		Qry.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorIgual, New TValue(Rutinas.GetDate(Now)))
+		Qry.Where(New TField("P", "Promocion_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Rutinas.GetDate(Now)))
 		Qry.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
 		Qry.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
 		Qry.Where(New TField("S", "Promocion_Id"), OperadoresFiltros.Igual, New TField("P", "Promocion_Id"))

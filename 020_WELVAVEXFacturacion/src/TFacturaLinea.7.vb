@@ -217,14 +217,14 @@ Partial Public Class TFacturaLinea
 
             ' Left joins keep items that have no tax set up. Those items then report a tax of
             ' 0.
-            Dim JImp As New TJoin(TTipoJoin.LEFT_JOIN, "Impuesto_Articulo", "D", True)
+            Dim JImp As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "D", True)
             With JImp
 
 
                 .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 .Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
             End With
-            Dim JImp1 As New TJoin(TTipoJoin.LEFT_JOIN, "Impuesto_Sucursal", "E", True)
+            Dim JImp1 As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "E", True)
 
             With JImp1
 
@@ -282,7 +282,7 @@ Partial Public Class TFacturaLinea
 
             ' The set is built as quoted enum names, so these names must match the values
             ' stored in the column.
-            Query.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.In, New TConjunto("'" + TArticuloVisibilidad.VentasYcompras.ToString + "','" + TArticuloVisibilidad.SoloVentas.ToString + "'"))
+            Query.Where(New TField("A", "Articulo_Visibilidad"), OperadoresFiltros.En, New TConjunto("'" + TArticuloVisibilidad.VentasYcompras.ToString + "','" + TArticuloVisibilidad.SoloVentas.ToString + "'"))
 
             Query.OrdenBy("A", "Articulo_Nombre")
 

@@ -19,26 +19,26 @@ Partial Public Class TFacturaLinea
     Private Function Buscar_Articulo_Info_Especifico(ByVal pEmp_id As Integer, ByVal pSuc_id As Integer, ByVal pBod_id As Integer, ByVal pArticulo_Id As String, ByVal pCliente_id As Integer, ByVal pVer_Incentivos As Boolean, ByVal pSustituto_Id As String) As DataTable
         Try
             ' Inner joins drop items with no record for the branch or for the warehouse.
-            Dim vJoin1 As New TJoin(TTipoJoin.Innerjoin, "Articulo_X_Sucursal", "B", True)
+            Dim vJoin1 As New TJoin(TTipoJoin.Inner, "Articulo_X_Sucursal", "B", True)
             With vJoin1
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             End With
 
-            Dim vJoin2 As New TJoin(TTipoJoin.Innerjoin, "Articulo_X_Bodega", "C", True)
+            Dim vJoin2 As New TJoin(TTipoJoin.Inner, "Articulo_X_Bodega", "C", True)
             With vJoin2
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
-            Dim vJoin3 As New TJoin(TTipoJoin.Leftjoin, "Impuesto_Articulo", "D", True)
+            Dim vJoin3 As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "D", True)
             With vJoin3
                 .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 .Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
             End With
 
-            Dim vJoin4 As New TJoin(TTipoJoin.Leftjoin, "Impuesto_Sucursal", "E", True)
+            Dim vJoin4 As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "E", True)
             With vJoin4
                 .Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TField("E", "Emp_id"))
                 .Where(New TField("D", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("E", "Impuesto_Id"))
@@ -50,19 +50,19 @@ Partial Public Class TFacturaLinea
             End With
 
             'PV_Alerta_Sucursal
-            Dim vJoin5 As New TJoin(TTipoJoin.Innerjoin, "PV_Alerta_Sucursal", "AT", True)
+            Dim vJoin5 As New TJoin(TTipoJoin.Inner, "PV_Alerta_Sucursal", "AT", True)
             With vJoin5
                 .Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AT", "PV_Alerta_Id"))
             End With
 
             'PV_Alerta_Articulo
-            Dim vJoin6 As New TJoin(TTipoJoin.Innerjoin, "PV_Alerta_Articulo", "AA", True)
+            Dim vJoin6 As New TJoin(TTipoJoin.Inner, "PV_Alerta_Articulo", "AA", True)
             With vJoin6
                 .Where(New TField("I", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("AA", "PV_Alerta_Id"))
             End With
 
             'PV_Tipo_Alerta
-            Dim vJoin7 As New TJoin(TTipoJoin.Innerjoin, "PV_Tipo_Alerta", "TA", True)
+            Dim vJoin7 As New TJoin(TTipoJoin.Inner, "PV_Tipo_Alerta", "TA", True)
             With vJoin7
                 .Where(New TField("I", "PV_Tipo_Alerta_Id"), OperadoresFiltros.Igual, New TField("TA", "PV_Tipo_Alerta_Id"))
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("TA", "Emp_Id"))
@@ -79,13 +79,13 @@ Partial Public Class TFacturaLinea
                 .From(vJoin7)
                 .Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                 .Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
-                .Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
-                .Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+                .Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
                 .Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pArticulo_Id))
+                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulo_Id))
             End With
 
-            Dim vJoinPrioridad As New TJoin(TTipoJoin.Innerjoin, vPrioridad, "P")
+            Dim vJoinPrioridad As New TJoin(TTipoJoin.Inner, vPrioridad, "P")
             With vJoinPrioridad
                 .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Igual, New TField("P", "Articulo_Id"))
                 .Where(New TField("TA", "PV_Tipo_Alerta_Prioridad"), OperadoresFiltros.Igual, New TField("P", "PV_Tipo_Alerta_Prioridad"))
@@ -110,13 +110,13 @@ Partial Public Class TFacturaLinea
                 .Where(New TField("I", "PV_Alerta_Activa"), OperadoresFiltros.Igual, New TValue(True))
                 ' Both date bounds are inclusive, so an alert is active on its first and last
                 ' moment.
-                .Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
-                .Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+                .Where(New TField("I", "PV_Alerta_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                .Where(New TField("I", "PV_Alerta_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
                 .Where(New TField("AT", "Sucursal_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pArticulo_Id))
+                .Where(New TField("AA", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulo_Id))
             End With
 
-            Dim vJoin8 As New TJoin(TTipoJoin.Innerjoin, vAlerta1, "J")
+            Dim vJoin8 As New TJoin(TTipoJoin.Inner, vAlerta1, "J")
             With vJoin8
                 .Where(New TField("K", "PV_Alerta_Id"), OperadoresFiltros.Igual, New TField("J", "PV_Alerta_Id"))
             End With
@@ -139,7 +139,7 @@ Partial Public Class TFacturaLinea
 
             ' Left join keeps items without an active alert; their alert columns are defaulted to
             ' empty text or False below.
-            Dim vJoin9 As New TJoin(TTipoJoin.Leftjoin, vAlerta2, "L")
+            Dim vJoin9 As New TJoin(TTipoJoin.Left, vAlerta2, "L")
             With vJoin9
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("L", "Articulo_Id"))
             End With
@@ -198,15 +198,15 @@ Partial Public Class TFacturaLinea
                     .Where(New TField("D", "Comision_Id"), OperadoresFiltros.Igual, New TField("H", "Comision_Id"))
                     .Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
                     .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
-                    .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pArticulo_Id))
+                    .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulo_Id))
                     ' Only headers in state AP whose date range includes the current moment
                     ' contribute incentives.
                     .Where(New TField("H", "Comision_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
-                    .Where(New TField("H", "Comision_Fecha_Inicial"), OperadoresFiltros.Menor_o_Igual, New TValue(Now))
-                    .Where(New TField("H", "Comision_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual, New TValue(Now))
+                    .Where(New TField("H", "Comision_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+                    .Where(New TField("H", "Comision_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
                 End With
 
-                Dim vjoin10 As New TJoin(TTipoJoin.Leftjoin, vq2, "G")
+                Dim vjoin10 As New TJoin(TTipoJoin.Left, vq2, "G")
                 With vjoin10
                     .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
                     .Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("G", "Suc_id"))
@@ -227,12 +227,12 @@ Partial Public Class TFacturaLinea
                     .Selected(New TField("Sustituto_Tipo"))
                     .From(New TFrom("Articulo_Sustituto_Detalle", True))
                     .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
-                    .Where(New TField("Sustituto_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pSustituto_Id))
+                    .Where(New TField("Sustituto_Id"), OperadoresFiltros.En, New TConjunto(pSustituto_Id))
                 End With
 
                 ' Inner join limits the result to items that belong to the requested substitute
                 ' groups.
-                Dim vJoin200 As New TJoin(TTipoJoin.Innerjoin, vq2, "M")
+                Dim vJoin200 As New TJoin(TTipoJoin.Inner, vq2, "M")
                 With vJoin200
                     .Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("M", "Articulo_Id"))
                 End With
@@ -242,7 +242,7 @@ Partial Public Class TFacturaLinea
             vq.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
             vq.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_id))
             vq.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBod_id))
-            vq.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contenida_en, New TConjunto(pArticulo_Id))
+            vq.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulo_Id))
             vq.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
             ' No rows sets _Eof, clears _MsgError, resets _Cols and returns Nothing. A failed

@@ -182,10 +182,10 @@ Public Class TInterface_CXC
             Query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Cuenta_Conta"))
             Query.From(New TFrom("impuesto", "I", True))
             Query.From(New TFrom("Cadena_Impuesto_Cuenta_Conta", "A", True))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Emp_Id))
-            Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Cadena_Id))
-            Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.ifIgual, New TField("A", "Emp_id"))
-            Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.ifIgual, New TField("A", "Impuesto_id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Emp_Id))
+            Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Cadena_Id))
+            Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
             Query.Open()
 
             For Each fila In Query.Data.Rows
@@ -227,13 +227,13 @@ Public Class TInterface_CXC
                         Query.From(New TFrom("impuesto", "I", True))
                         Query.From(New TFrom("Cadena_Impuesto_Cuenta_Conta", "A", True))
                         Query.From(New TFrom("PV_Servicio_Impuesto", "S", True))
-                        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Emp_Id))
-                        Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Cadena_Id))
-                        Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.ifIgual, New TField("A", "Emp_id"))
-                        Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.ifIgual, New TField("A", "Impuesto_id"))
-                        Query.Where(New TField("S", "Emp_id"), OperadoresFiltros.ifIgual, New TField("I", "Emp_id"))
-                        Query.Where(New TField("S", "Servicio_id"), OperadoresFiltros.ifIgual, New TValue(rServ("Servicio_id")))
-                        Query.Where(New TField("S", "Impuesto_id"), OperadoresFiltros.ifIgual, New TField("I", "Impuesto_id"))
+                        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Emp_Id))
+                        Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Cadena_Id))
+                        Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                        Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
+                        Query.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("I", "Emp_id"))
+                        Query.Where(New TField("S", "Servicio_id"), OperadoresFiltros.Igual, New TValue(rServ("Servicio_id")))
+                        Query.Where(New TField("S", "Impuesto_id"), OperadoresFiltros.Igual, New TField("I", "Impuesto_id"))
 
                         ' If this query does not open, the service gets no tax lines and no
                         ' error is raised.
@@ -412,10 +412,10 @@ Public Class TInterface_CXC
             Query.Selected(New WELVAVEX.AccesoDatos.TField("A", "Impuesto_Cuenta_Conta"))
             Query.From(New TFrom("impuesto", "I", True))
             Query.From(New TFrom("Cadena_Impuesto_Cuenta_Conta", "A", True))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Emp_Id))
-            Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.ifIgual, New TValue(Sucursal.Col.Cadena_Id))
-            Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.ifIgual, New TField("A", "Emp_id"))
-            Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.ifIgual, New TField("A", "Impuesto_id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Emp_Id))
+            Query.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Sucursal.Col.Cadena_Id))
+            Query.Where(New TField("I", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("I", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
 
             ' Unlike the sale entry, a failed tax query here aborts the whole entry.
             If Not Query.Open Then Throw New Exception(Query.MSG_Error)

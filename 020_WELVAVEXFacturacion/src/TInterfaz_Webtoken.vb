@@ -70,7 +70,7 @@ Public Class TInterfaz_Webtoken
             LvQueryKey.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
             ' Sorting on Consecutivo descending with Top 1 returns the most recently inserted row
             ' for this company and chain, not the one with the latest generation date.
-            LvQueryKey.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Desc)
+            LvQueryKey.OrdenBy(New TField("A", "Consecutivo"), TipoOrden.Descendente)
             If LvQueryKey.Open() Then
                 If LvQueryKey.RowCount > 0 Then
                     _Eof = False

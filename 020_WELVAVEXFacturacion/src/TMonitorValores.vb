@@ -17,16 +17,16 @@ Public Class TMonitorValores
             Const RPT_Deposito_Pendiente As String = "Deposito_Pendiente"
 
             Dim Qry As New TQuery(_Transaccion.Conexion)
-            Dim JoinSuc As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
-            Dim JoinCad As New TJoin(TTipoJoin.LeftJoin, "Cadena", "C", True)
-            Dim JoinZona As New TJoin(TTipoJoin.LeftJoin, "Zona", "Z", True)
-            Dim JoinTipo As New TJoin(TTipoJoin.LeftJoin, "Tipo_Sucursal", "T", True)
-            Dim JoinNivel1 As New TJoin(TTipoJoin.LeftJoin, "Nivel1", "N", True)
-            Dim JoinUser As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "U", True)
+            Dim JoinSuc As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+            Dim JoinCad As New TJoin(TTipoJoin.Left, "Cadena", "C", True)
+            Dim JoinZona As New TJoin(TTipoJoin.Left, "Zona", "Z", True)
+            Dim JoinTipo As New TJoin(TTipoJoin.Left, "Tipo_Sucursal", "T", True)
+            Dim JoinNivel1 As New TJoin(TTipoJoin.Left, "Nivel1", "N", True)
+            Dim JoinUser As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
             ' Inner join: a branch with no Monto_Maximo_Acumulado row in Parametro_Sucursal drops
             ' out of the report entirely, whatever it collected.
-            Dim JoinParm As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P", True)
-            Dim JoinSegSucxUser As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim JoinParm As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "P", True)
+            Dim JoinSegSucxUser As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "X", True)
 
             JoinSuc.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             JoinSuc.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
@@ -71,7 +71,7 @@ Public Class TMonitorValores
                 ' Parametro_Valor is cast to decimal with null read as 0. All rows of a branch
                 ' join the same parameter row, so the average returns that value unchanged, e.g.
                 ' 5000 and 5000 give 5000.
-                .Selected(New TAVG(New TCast(New TIsNull(New TField("P", "Parametro_Valor"), New TValue(0)), TypeField.Decimal), "Monto_Maximo_Acumulado"))
+                .Selected(New TAVG(New TCast(New TIsNull(New TField("P", "Parametro_Valor"), New TValue(0)), TypeField.Float), "Monto_Maximo_Acumulado"))
 
                 .Selected(New TField("A", "Fecha_Consulta"))
 
@@ -116,10 +116,10 @@ Public Class TMonitorValores
     Public Function Consulta_Detallada(pEmp_Id As Integer, pSuc_Id As Integer, pFecha_Inicial As DateTime, pUsuario_Id As Integer) As Boolean
         Try
             Dim Qry As New TQuery(_Transaccion.Conexion)
-            Dim JoinSuc As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
-            Dim JoinUser As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "U", True)
-            Dim JoinParm As New TJoin(TTipoJoin.InnerJoin, "Parametro_Sucursal", "P", True)
-            Dim JoinSegSucxUser As New TJoin(TTipoJoin.InnerJoin, "Seg_Sucursal_x_Usuario", "X", True)
+            Dim JoinSuc As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+            Dim JoinUser As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
+            Dim JoinParm As New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "P", True)
+            Dim JoinSegSucxUser As New TJoin(TTipoJoin.Inner, "Seg_Sucursal_x_Usuario", "X", True)
 
             JoinSuc.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             JoinSuc.Where(New TField("S", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))

@@ -62,14 +62,14 @@ Partial Public Class TOperacionCaja
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Me._Cols.Caja_id))
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Cierre_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Me._Cols.Cierre_id))
                 ' Restricts the row set to subdocuments whose Doc_id is in the set "1".
-                .Where(New WELVAVEX.AccesoDatos.TField("B", "Doc_id"), OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto("1"))
+                .Where(New WELVAVEX.AccesoDatos.TField("B", "Doc_id"), OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto("1"))
                 .GroupBy("A", "Emp_id")
                 .GroupBy("A", "Suc_id")
                 .GroupBy("A", "Caja_id")
                 .GroupBy("A", "Cierre_id")
                 .GroupBy("B", "SubDoc_id")
                 .GroupBy("B", "SubDoc_Nombre")
-                .OrdenBy("B", "SubDoc_id", TipoOrden.Asc)
+                .OrdenBy("B", "SubDoc_id", TipoOrden.Ascendente)
                 If .Open Then
                     ' With no subdocument rows there is nothing to report on, so ticket amounts
                     ' are never read.

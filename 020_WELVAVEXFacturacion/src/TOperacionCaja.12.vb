@@ -119,13 +119,13 @@ Partial Public Class TOperacionCaja
             _Art.From(New TFrom("Articulo_Info", "A", True))
             _Art.From(New TFrom("Caja_Cierre_Articulos", "C", True))
 
-            _Art.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
+            _Art.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             ' Only A.Emp_id is compared with the value. C is tied to it through this equality.
-            _Art.Where(New TField("C", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
-            _Art.Where(New TField("C", "Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_id))
-            _Art.Where(New TField("C", "Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_id))
-            _Art.Where(New TField("C", "Cierre_id"), OperadoresFiltros._Igual, New TValue(_Cols.Cierre_id))
-            _Art.Where(New TField("C", "Articulo_id"), OperadoresFiltros._Igual, New TField("A", "Articulo_id"))
+            _Art.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            _Art.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            _Art.Where(New TField("C", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            _Art.Where(New TField("C", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            _Art.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
             ' Any earlier Articulos content is discarded. Afterwards the DataSet holds only this
             ' query's result as table 0.
@@ -164,9 +164,9 @@ Partial Public Class TOperacionCaja
 
             ' The update is limited to the one register identified by company, branch and
             ' register.
-            _Update.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            _Update.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_id))
-            _Update.Where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_id))
+            _Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            _Update.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
 
             If _Update.Execute Then
                 Return True
@@ -201,11 +201,11 @@ Partial Public Class TOperacionCaja
                     ' Reads Cantidad_cierre and Articulo_id, which match the columns loaded by
                     ' Determina_Articulos.
                     _Update.SetValue("Cantidad_Cierre", New TValue(Registro("Cantidad_cierre")))
-                    _Update.Where(New TField("Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-                    _Update.Where(New TField("Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_id))
-                    _Update.Where(New TField("Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_id))
-                    _Update.Where(New TField("Cierre_id"), OperadoresFiltros._Igual, New TValue(_Cols.Cierre_id))
-                    _Update.Where(New TField("Articulo_id"), OperadoresFiltros._Igual, New TValue(Registro("Articulo_id")))
+                    _Update.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                    _Update.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                    _Update.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                    _Update.Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+                    _Update.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(Registro("Articulo_id")))
 
                     If Not _Update.Execute Then
                         _MsgError = _Update.MSG_Error
@@ -234,14 +234,14 @@ Partial Public Class TOperacionCaja
             ' The seven parameters are passed by position, so their order must match the stored
             ' procedure's parameter list.
             _Delete.SpName = "PV_Cerrar_Caja"
-            _Delete.Param(New TValue(_Cols.Emp_id), TTipoParamSP._Entrada)
-            _Delete.Param(New TValue(_Cols.Suc_id), TTipoParamSP._Entrada)
-            _Delete.Param(New TValue(_Cols.Caja_id), TTipoParamSP._Entrada)
-            _Delete.Param(New TValue(_Cols.Operacion_id), TTipoParamSP._Entrada)
-            _Delete.Param(New TValue(_Cols.Cierre_id), TTipoParamSP._Entrada)
-            _Delete.Param(New TValue(_Cols.Deposito), TTipoParamSP._Entrada)
+            _Delete.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            _Delete.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            _Delete.Param(New TValue(_Cols.Caja_id), TTipoParamSP.Input)
+            _Delete.Param(New TValue(_Cols.Operacion_id), TTipoParamSP.Input)
+            _Delete.Param(New TValue(_Cols.Cierre_id), TTipoParamSP.Input)
+            _Delete.Param(New TValue(_Cols.Deposito), TTipoParamSP.Input)
             ' The closing date comes from the argument, not from _Cols.Fecha_Cierre.
-            _Delete.Param(New TValue(pFecha_Cierre), TTipoParamSP._Entrada)
+            _Delete.Param(New TValue(pFecha_Cierre), TTipoParamSP.Input)
 
             If Not _Delete.Execute Then
                 _MsgError = _Delete.MSG_Error
@@ -296,10 +296,10 @@ Partial Public Class TOperacionCaja
             _Table.Selected(New TField("A", "Emp_id"))
             _Table.From(New TFrom("Caja_Cierre_Bitacora", "A", True))
 
-            _Table.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            _Table.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_id))
-            _Table.Where(New TField("A", "Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_id))
-            _Table.Where(New TField("A", "Cierre_id"), OperadoresFiltros._Igual, New TValue(_Cols.Cierre_id))
+            _Table.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Table.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            _Table.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            _Table.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
 
             If _Table.Open Then
                 ' A failed query also returns False, the same as "not found". Callers must look at
@@ -329,13 +329,13 @@ Partial Public Class TOperacionCaja
             _Table.Selected(New TField("A", "Emp_id"))
             _Table.From(New TFrom("Caja_Cierre_Faltante", "A", True))
 
-            _Table.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_id))
-            _Table.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_id))
-            _Table.Where(New TField("A", "Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_id))
+            _Table.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _Table.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            _Table.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
             ' This check also filters by Operacion_Id, while ExistsCaja_Cierre_Bitacora does not.
             ' A log row for the same closing under any operation counts as existing there.
-            _Table.Where(New TField("A", "Operacion_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Operacion_id))
-            _Table.Where(New TField("A", "Cierre_id"), OperadoresFiltros._Igual, New TValue(_Cols.Cierre_id))
+            _Table.Where(New TField("A", "Operacion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Operacion_id))
+            _Table.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
 
             If _Table.Open Then
                 ' A failed query returns False, the same as "no shortage recorded". Only _MsgError

@@ -137,9 +137,9 @@ Partial Public Class TOperacionCaja
 
         Cmd.Selected(New TMax(New TField("A", "Cierre_ID"), "Maximo"))
         Cmd.From(New TFrom("Caja_Cierre", "A", True))
-        Cmd.Where(New TField("A", "Emp_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Emp_id))
-        Cmd.Where(New TField("A", "Suc_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Suc_id))
-        Cmd.Where(New TField("A", "Caja_id"), OperadoresFiltros.Iguales, New TValue(_Cols.Caja_id))
+        Cmd.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        Cmd.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+        Cmd.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
 
         If Cmd.Open Then
             ' MAX returns NULL when the register has no closings yet, so numbering starts at 1.
@@ -175,10 +175,10 @@ Partial Public Class TOperacionCaja
                 Cmd.Selected(New TField("Tipo_Id"))
                 Cmd.Selected(New TField("Pago_Total"))
                 Cmd.From(New TFrom("CXC_Recibo_Pago", True))
-                Cmd.Where(New TField("Emp_Id"), Iguales, New TValue(pCadenaID))
-                Cmd.Where(New TField("Suc_Id"), Iguales, New TValue(_Cols.Suc_id))
-                Cmd.Where(New TField("Caja_Id"), Iguales, New TValue(_Cols.Caja_id))
-                Cmd.Where(New TField("Recibo_Id"), Iguales, New TValue(RowR("ID")))
+                Cmd.Where(New TField("Emp_Id"), Igual, New TValue(pCadenaID))
+                Cmd.Where(New TField("Suc_Id"), Igual, New TValue(_Cols.Suc_id))
+                Cmd.Where(New TField("Caja_Id"), Igual, New TValue(_Cols.Caja_id))
+                Cmd.Where(New TField("Recibo_Id"), Igual, New TValue(RowR("ID")))
 
                 If Cmd.Open Then
                     ' Every payment row of each receipt is taken. Receipts with no
@@ -222,11 +222,11 @@ Partial Public Class TOperacionCaja
                 Dim Cmd As TQuery = New TQuery(_Transaccion.Conexion)
                 Cmd.Selected(New TField("Emp_Id"))
                 Cmd.From(New TFrom("Caja_Cierre_Faltante", True))
-                Cmd.Where(New TField("Emp_Id"), Iguales, New TValue(_Cols.Emp_id))
-                Cmd.Where(New TField("Suc_Id"), Iguales, New TValue(_Cols.Suc_id))
-                Cmd.Where(New TField("Caja_Id"), Iguales, New TValue(_Cols.Caja_id))
-                Cmd.Where(New TField("Operacion_Id"), Iguales, New TValue(_Cols.Operacion_id))
-                Cmd.Where(New TField("Cierre_id"), Iguales, New TValue(_Cols.Cierre_id))
+                Cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_id))
+                Cmd.Where(New TField("Suc_Id"), Igual, New TValue(_Cols.Suc_id))
+                Cmd.Where(New TField("Caja_Id"), Igual, New TValue(_Cols.Caja_id))
+                Cmd.Where(New TField("Operacion_Id"), Igual, New TValue(_Cols.Operacion_id))
+                Cmd.Where(New TField("Cierre_id"), Igual, New TValue(_Cols.Cierre_id))
 
                 ' If a shortage row already exists for this operation and closing, the function
                 ' returns True without recalculating, so a closing is never charged twice.
@@ -258,10 +258,10 @@ Partial Public Class TOperacionCaja
                 Cmd.Selected(New TField("Cierre_Ret_Monedero"))
                 Cmd.Selected(New TField("Cierre_Ret_NotaCredito"))
                 Cmd.From(New TFrom("Caja_Cierre", True))
-                Cmd.Where(New TField("Emp_id"), Iguales, New TValue(_Cols.Emp_id))
-                Cmd.Where(New TField("Suc_id"), Iguales, New TValue(_Cols.Suc_id))
-                Cmd.Where(New TField("Caja_id"), Iguales, New TValue(_Cols.Caja_id))
-                Cmd.Where(New TField("Cierre_id"), Iguales, New TValue(_Cols.Cierre_id))
+                Cmd.Where(New TField("Emp_id"), Igual, New TValue(_Cols.Emp_id))
+                Cmd.Where(New TField("Suc_id"), Igual, New TValue(_Cols.Suc_id))
+                Cmd.Where(New TField("Caja_id"), Igual, New TValue(_Cols.Caja_id))
+                Cmd.Where(New TField("Cierre_id"), Igual, New TValue(_Cols.Cierre_id))
 
                 If Cmd.Open Then
                     If Cmd.RowCount > 0 Then

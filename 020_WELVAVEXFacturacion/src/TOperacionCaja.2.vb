@@ -135,8 +135,8 @@ Partial Public Class TOperacionCaja
             ' When this is true, the range on the opening date includes both ends and pCierre_Id
             ' is ignored. When false, the date parameters are ignored.
             If pTipo_Busqueda Then
-                Catalogo.Where(New TField("A", "Cierre_Fecha_Apertura"), OperadoresFiltros.Mayor_Igual_que, New TValue(pFecg_Desde))
-                Catalogo.Where(New TField("A", "Cierre_Fecha_Apertura"), OperadoresFiltros.Menor_Igual_que, New TValue(pFech_Hasta))
+                Catalogo.Where(New TField("A", "Cierre_Fecha_Apertura"), OperadoresFiltros.MayorOIgual, New TValue(pFecg_Desde))
+                Catalogo.Where(New TField("A", "Cierre_Fecha_Apertura"), OperadoresFiltros.MenorOIgual, New TValue(pFech_Hasta))
             Else
                 Catalogo.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(pCierre_Id))
             End If
@@ -187,7 +187,7 @@ Partial Public Class TOperacionCaja
             ' Builds the "Caja" column as "id - name". The loop below reads the id back from this
             ' text, so changing the order or the separator breaks that parse.
             Dim ExMoneda As New TConcat(New TConvertToString(New TField("A", "Caja_Id")), New TField("C", "Caja_Nombre"), "Caja", " - ")
-            Catalogo.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Apertura"), FormatoFechas.DD_MM_YYYY, "Fecha"))
+            Catalogo.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Apertura"), FormatoFechas.ddMMYYYY, "Fecha"))
             ' Billed covers only cash, card, check, coupon and credit note. Monedero, Puntos and
             ' CoPago are left out, so they never count toward the withdrawal limit.
             Dim ExMontoFacturado As New TExpOperation(New TField("A", "Cierre_FP_Efectivo"), OperacionExp.Suma, New TField("A", "Cierre_FP_Tarjeta"))

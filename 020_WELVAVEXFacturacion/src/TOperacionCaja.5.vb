@@ -109,7 +109,7 @@ Partial Public Class TOperacionCaja
                 ' -150.00.
                 .Selected(New TField("RC", "Recibo_ID", "ID"))
                 .Selected(New TValue("REC(AN)", "TipoDoc"))
-                .Selected(New TExpOperation(New TField("RC", "Recibo_Monto"), OperacionExp.Multiplicacion, New TValue(-1), "Total")) 'MULTIPLICO POR -1 para sacar negativo
+                .Selected(New TExpOperation(New TField("RC", "Recibo_Monto"), OperacionExp.Mult, New TValue(-1), "Total")) 'MULTIPLICO POR -1 para sacar negativo
                 .Selected(New TValue("", "En_linea"))
                 .From(New TFrom("CXC_Recibo", "RC", True))
                 .Where(New TField("RC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpID))
@@ -144,8 +144,8 @@ Partial Public Class TOperacionCaja
                 .Where(New TField("RC", "Caja_Id"), OperadoresFiltros.Igual, New TField(pCajaID))
                 .Where(New TField("RC", "Cierre_Id"), OperadoresFiltros.Igual, New TField(pCierreID))
                 .Where(New TField("RC", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(TTipoRecibo.APERTURA_CAJA))
-                .OrdenBy("", "ID", TipoOrden.ASC)
-                .OrdenBy("", "TipoDoc", TipoOrden.ASC)
+                .OrdenBy("", "ID", TipoOrden.Ascendente)
+                .OrdenBy("", "TipoDoc", TipoOrden.Ascendente)
             End With
             ' With this False, the ticket and invoice rows are joined as a plain UNION, not
             ' UNION ALL. A row equal in all four columns in both tables is listed once.

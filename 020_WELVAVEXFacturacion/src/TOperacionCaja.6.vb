@@ -56,7 +56,7 @@ Partial Public Class TOperacionCaja
                 .Where(New TField("S", "SubDoc_id"), , New TField("FE", "SubDoc_id"))
                 ' Subdocuments whose consecutive type is TC, CF, FC, NC or ND are left out. Qr2
                 ' repeats this filter so both halves of the union leave out the same types.
-                .Where(New TField("S", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.NotIn, New TConjunto("'TC','CF','FC','NC','ND'"))
+                .Where(New TField("S", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.No_En, New TConjunto("'TC','CF','FC','NC','ND'"))
             End With
 
 
@@ -82,7 +82,7 @@ Partial Public Class TOperacionCaja
                 .Where(New TField("S", "Emp_id"), , New TField("FE", "Emp_id"))
                 .Where(New TField("S", "Doc_id"), , New TField("FE", "TipoDoc_id"))
                 .Where(New TField("S", "SubDoc_id"), , New TField("FE", "SubDoc_id"))
-                .Where(New TField("S", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.NotIn, New TConjunto("'TC','CF','FC','NC','ND'"))
+                .Where(New TField("S", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.No_En, New TConjunto("'TC','CF','FC','NC','ND'"))
             End With
 
 
@@ -125,7 +125,7 @@ Partial Public Class TOperacionCaja
 
                 .Selected(New TField("A", "Operacion_Id", "Operacion_Id"))
                 .Selected(New TField("A", "Cierre_id", "Cierre_id"))
-                .Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.CortaConMinutos, "Fecha"))
+                .Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.YYYYMMddHHmmss, "Fecha"))
                 .Selected(Caja)
                 .Selected(Usuario)
                 .Selected(New TField("A", "Cierre_Estado", "Estado"))
@@ -182,9 +182,9 @@ Partial Public Class TOperacionCaja
             Dim Usuario As New TConcat(New TConvertToString(New TField("A", "Usuario_Id")), New TField("B", "Usuario_Nombre"), "Usuario", " - ")
             With mSql
                 .Selected(New TField("A", "Cierre_id", "Cierre_id"))
-                .Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.CortaConMinutos, "Fecha"))
-                .Selected(New TDatePart(New TField("A", "Cierre_Fecha"), PartOfDate.Year, "Fecha_Anio"))
-                .Selected(New TDatePart(New TField("A", "Cierre_Fecha"), PartOfDate.Month, "Fecha_Mes"))
+                .Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMddHHmmss, "Fecha"))
+                .Selected(New TDatePart(New TField("A", "Cierre_Fecha"), PartOfDate.YYYY, "Fecha_Anio"))
+                .Selected(New TDatePart(New TField("A", "Cierre_Fecha"), PartOfDate.MM, "Fecha_Mes"))
                 .Selected(Caja)
                 .Selected(Usuario)
                 .From(New TFrom("Caja_Cierre_Z", "A", True))
@@ -199,8 +199,8 @@ Partial Public Class TOperacionCaja
                 .Where(New TField("C", "Caja_Id"), , New TField("A", "Caja_Id"))
                 ' Year and month come from the clock at call time. Once a month ends, its daily
                 ' closings that were never grouped no longer appear here.
-                .Where(New TDatePart(New TField("Cierre_Fecha"), PartOfDate.Year, ""), , New TValue(Now.ToString("yyyy")))
-                .Where(New TDatePart(New TField("Cierre_Fecha"), PartOfDate.Month, ""), , New TValue(Now.ToString("MM")))
+                .Where(New TDatePart(New TField("Cierre_Fecha"), PartOfDate.YYYY, ""), , New TValue(Now.ToString("yyyy")))
+                .Where(New TDatePart(New TField("Cierre_Fecha"), PartOfDate.MM, ""), , New TValue(Now.ToString("MM")))
                 ' A value of 0 marks a daily closing that is not yet in a monthly closing.
                 .Where(New TField("A", "Cierre_Z_Mensual_id"), , New TValue("0"))
 

@@ -30,7 +30,7 @@ Partial Public Class TOperacionCaja
                                       New TField("C", "Caja_Nombre"), "Caja", " - ")
 
 
-            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Apertura"), FormatoFechas.DD_MM_YYYY, "Fecha"))
+            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Apertura"), FormatoFechas.ddMMYYYY, "Fecha"))
 
             ' Each step wraps the previous sum. By NDEBI the expression holds cash, card, cheque,
             ' coupon and credit-note amounts, whatever the variable names suggest.
@@ -63,24 +63,24 @@ Partial Public Class TOperacionCaja
             Sql.From(New TFrom("Seg_Usuario", "B", True))
             Sql.From(New TFrom("Caja", "C", True))
 
-            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros._igual, New TValue(Param.Sucursal))
-            Sql.Where((New TField("A", "Caja_Id")), OperadoresFiltros._igual, New TValue(Param.Caja))
+            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Sql.Where((New TField("A", "Caja_Id")), OperadoresFiltros.Igual, New TValue(Param.Caja))
 
-            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros._igual, (New TField("A", "Usuario_Id")))
+            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros.Igual, (New TField("A", "Usuario_Id")))
 
-            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros._igual, (New TField("A", "Emp_Id")))
-            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros._igual, (New TField("A", "Suc_Id")))
-            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros._igual, (New TField("A", "Caja_Id")))
+            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros.Igual, (New TField("A", "Emp_Id")))
+            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros.Igual, (New TField("A", "Suc_Id")))
+            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros.Igual, (New TField("A", "Caja_Id")))
 
             ' Either state counts as a pending shift.
-            Sql.WhereOR((New TField("A", "Cierre_Estado")), OperadoresFiltros._igual, (New TValue("OPEN")))
-            Sql.WhereOR((New TField("A", "Cierre_Estado")), OperadoresFiltros._igual, New TValue("HOLD"))
+            Sql.WhereOR((New TField("A", "Cierre_Estado")), OperadoresFiltros.Igual, (New TValue("OPEN")))
+            Sql.WhereOR((New TField("A", "Cierre_Estado")), OperadoresFiltros.Igual, New TValue("HOLD"))
 
             ' A shift whose payments and credits are all zero is not pending. For example,
             ' payments 0 and credits 0 give 0 and fail the filter, while payments 100 give 100 and
             ' pass.
-            Sql.Where(CAJAS, OperadoresFiltros._mayor, (New TValue(0)))
+            Sql.Where(CAJAS, OperadoresFiltros.Mayor, (New TValue(0)))
             If Sql.Open Then
                 ' Only the existence of a row matters here. None of the selected columns are read.
                 If Sql.RowCount > 0 Then
@@ -119,7 +119,7 @@ Partial Public Class TOperacionCaja
             Sql.Selected(New TField("A", "Cierre_id", "Cierre_id"))
             ' Fecha is display text. Filters and ordering use the raw column because DD_MM_YYYY
             ' text would not compare or sort chronologically.
-            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.DD_MM_YYYY, "Fecha"))
+            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.ddMMYYYY, "Fecha"))
             Sql.Selected(Caja)
             Sql.Selected(Usuario)
 
@@ -127,20 +127,20 @@ Partial Public Class TOperacionCaja
             Sql.From(New TFrom("Seg_Usuario", "B", True))
             Sql.From(New TFrom("Caja", "C", True))
 
-            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros._igual, New TValue(Param.Sucursal))
+            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
-            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros._igual, (New TField("A", "Usuario_Id")))
+            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros.Igual, (New TField("A", "Usuario_Id")))
 
-            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros._igual, (New TField("A", "Emp_Id")))
-            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros._igual, (New TField("A", "Suc_Id")))
-            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros._igual, (New TField("A", "Caja_Id")))
+            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros.Igual, (New TField("A", "Emp_Id")))
+            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros.Igual, (New TField("A", "Suc_Id")))
+            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros.Igual, (New TField("A", "Caja_Id")))
 
-            Sql.Where((New TField("A", "Cierre_Estado")), OperadoresFiltros._igual, (New TValue("CLOSE")))
+            Sql.Where((New TField("A", "Cierre_Estado")), OperadoresFiltros.Igual, (New TValue("CLOSE")))
             ' Both sides are reduced to the day. A closing at any hour on FechaDesde or FechaHasta
             ' falls inside the range, so both ends are inclusive.
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._mayorIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._menorIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MayorOIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha_Cierre"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MenorOIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
 
             ' Rows are grouped by register, then ordered by closing date within each register.
             Sql.OrdenBy("A", "Caja_id", TipoOrden.Ascendente)
@@ -187,7 +187,7 @@ Partial Public Class TOperacionCaja
 
 
             Sql.Selected(New TField("A", "Cierre_id", "Cierre_id"))
-            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.DD_MM_YYYY, "Fecha"))
+            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             Sql.Selected(Caja)
             Sql.Selected(Usuario)
 
@@ -195,19 +195,19 @@ Partial Public Class TOperacionCaja
             Sql.From(New TFrom("Seg_Usuario", "B", True))
             Sql.From(New TFrom("Caja", "C", True))
 
-            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros._igual, New TValue(Param.Sucursal))
+            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
-            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros._igual, (New TField("A", "Usuario_Id")))
+            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros.Igual, (New TField("A", "Usuario_Id")))
 
-            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros._igual, (New TField("A", "Emp_Id")))
-            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros._igual, (New TField("A", "Suc_Id")))
-            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros._igual, (New TField("A", "Caja_Id")))
+            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros.Igual, (New TField("A", "Emp_Id")))
+            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros.Igual, (New TField("A", "Suc_Id")))
+            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros.Igual, (New TField("A", "Caja_Id")))
 
             ' The day-only comparison makes both ends of the range inclusive, as in the daily
             ' list.
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._mayorIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._menorIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MayorOIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MenorOIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
 
             Sql.OrdenBy("A", "Caja_id", TipoOrden.Ascendente)
             Sql.OrdenBy("A", "Cierre_Fecha", TipoOrden.Ascendente)
@@ -251,7 +251,7 @@ Partial Public Class TOperacionCaja
 
 
             Sql.Selected(New TField("A", "Cierre_id", "Cierre_id"))
-            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.DD_MM_YYYY, "Fecha"))
+            Sql.Selected(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
 
             Sql.Selected(Caja)
             Sql.Selected(Usuario)
@@ -260,18 +260,18 @@ Partial Public Class TOperacionCaja
             Sql.From(New TFrom("Seg_Usuario", "B", True))
             Sql.From(New TFrom("Caja", "C", True))
 
-            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros._igual, New TValue(Param.Sucursal))
+            Sql.Where((New TField("A", "Emp_Id")), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Sql.Where((New TField("A", "Suc_Id")), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
-            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros._igual, (New TField("A", "Usuario_Id")))
+            Sql.Where((New TField("B", "Usuario_Id")), OperadoresFiltros.Igual, (New TField("A", "Usuario_Id")))
 
-            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros._igual, (New TField("A", "Emp_Id")))
-            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros._igual, (New TField("A", "Suc_Id")))
-            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros._igual, (New TField("A", "Caja_Id")))
+            Sql.Where((New TField("C", "Emp_Id")), OperadoresFiltros.Igual, (New TField("A", "Emp_Id")))
+            Sql.Where((New TField("C", "Suc_Id")), OperadoresFiltros.Igual, (New TField("A", "Suc_Id")))
+            Sql.Where((New TField("C", "Caja_Id")), OperadoresFiltros.Igual, (New TField("A", "Caja_Id")))
 
             ' Only the day of Cierre_Fecha is compared, so both range ends are inclusive.
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._mayorIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
-            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYY_MM_DD, "")), OperadoresFiltros._menorIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MayorOIgual, (New TValue(CDate(Param.FechaDesde.ToString("yyyy/MM/dd")))))
+            Sql.Where((New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMdd, "")), OperadoresFiltros.MenorOIgual, (New TValue(CDate(Param.FechaHasta.ToString("yyyy/MM/dd")))))
 
             Sql.OrdenBy("A", "Caja_id", TipoOrden.Ascendente)
             Sql.OrdenBy("A", "Cierre_Fecha", TipoOrden.Ascendente)

@@ -106,9 +106,9 @@ Partial Public Class TOperacionCaja
 
             _QueryComp.From(New TFrom("Caja_Cierre_Z", "A", True))
 
-            _QueryComp.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            _QueryComp.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            _QueryComp.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
+            _QueryComp.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            _QueryComp.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            _QueryComp.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
             'Búsqueda por llave Primaria o filtro por fecha 
             '   dependiendo del parámetro de cierre
 
@@ -116,10 +116,10 @@ Partial Public Class TOperacionCaja
                 ' Both sides are reduced to the date alone, so the time of day is ignored. For
                 ' example, a Fecha_Cierre at 14:30 matches a closing stored at 09:05 on the same
                 ' day, and every closing of that day is returned.
-                _QueryComp.Where(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.FechaYMD, ""),
-                                 OperadoresFiltros.opIgual, New TValue(CDate(_Cols.Fecha_Cierre.ToString("yyyy/MM/dd"))))
+                _QueryComp.Where(New TDateTOString(New TField("A", "Cierre_Fecha"), FormatoFechas.YYYYMMdd, ""),
+                                 OperadoresFiltros.Igual, New TValue(CDate(_Cols.Fecha_Cierre.ToString("yyyy/MM/dd"))))
             Else
-                _QueryComp.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
+                _QueryComp.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
             End If
 
 

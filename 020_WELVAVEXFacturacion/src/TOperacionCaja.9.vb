@@ -311,11 +311,11 @@ Partial Public Class TOperacionCaja
 
             ' Parameters are passed by position with no names. Keep the order Emp_id, Suc_id,
             ' Caja_id, Fecha_Cierre, Usuario_id.
-            _Sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Caja_id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Fecha_Cierre), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(_Cols.Usuario_id), TTipoParamSP.Entrada)
+            _Sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Caja_id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Fecha_Cierre), TTipoParamSP.Input)
+            _Sp.Param(New TValue(_Cols.Usuario_id), TTipoParamSP.Input)
 
             If _Sp.Execute() Then
                 _Transaccion.Commit()

@@ -81,38 +81,38 @@ Partial Public Class TOperacionCaja
                 ' Each column is set to its stored value plus the new one, not replaced. Calling
                 ' Modify twice with the same values counts the sale twice, and a zero value leaves
                 ' the column as it was.
-                .SetValue("Cierre_Articulos", New TExpOperation(New TField("Cierre_Articulos"), OperacionExp.kSuma, New TValue(_Cols.Articulos_Cantidad)))
+                .SetValue("Cierre_Articulos", New TExpOperation(New TField("Cierre_Articulos"), OperacionExp.Suma, New TValue(_Cols.Articulos_Cantidad)))
 
-                .SetValue("Cierre_Costo", New TExpOperation(New TField("Cierre_Costo"), OperacionExp.kSuma, New TValue(_Cols.Costo)))
-                .SetValue("Cierre_Exento", New TExpOperation(New TField("Cierre_Exento"), OperacionExp.kSuma, New TValue(_Cols.Exento)))
-                .SetValue("Cierre_Exento_Bruto", New TExpOperation(New TField("Cierre_Exento_Bruto"), OperacionExp.kSuma, New TValue(_Cols.Exento_Bruto)))
-                .SetValue("Cierre_Gravado", New TExpOperation(New TField("Cierre_Gravado"), OperacionExp.kSuma, New TValue(_Cols.Gravado)))
-                .SetValue("Cierre_Gravado_Bruto", New TExpOperation(New TField("Cierre_Gravado_Bruto"), OperacionExp.kSuma, New TValue(_Cols.Gravado_Bruto)))
-                .SetValue("Cierre_Subtotal", New TExpOperation(New TField("Cierre_Subtotal"), OperacionExp.kSuma, New TValue(_Cols.Subtotal)))
-                .SetValue("Cierre_Descuento", New TExpOperation(New TField("Cierre_Descuento"), OperacionExp.kSuma, New TValue(_Cols.Descuento)))
-                .SetValue("Cierre_Impuesto", New TExpOperation(New TField("Cierre_Impuesto"), OperacionExp.kSuma, New TValue(_Cols.Impuesto)))
-                .SetValue("Cierre_Gasto", New TExpOperation(New TField("Cierre_Gasto"), OperacionExp.kSuma, New TValue(_Cols.Gasto)))
-                .SetValue("Cierre_Servicio", New TExpOperation(New TField("Cierre_Servicio"), OperacionExp.kSuma, New TValue(_Cols.Servicio)))
-                .SetValue("Cierre_Total_Sin_Redondeo", New TExpOperation(New TField("Cierre_Total_Sin_Redondeo"), OperacionExp.kSuma, New TValue(_Cols.Total_Sin_Redondeo)))
-                .SetValue("Cierre_Total", New TExpOperation(New TField("Cierre_Total"), OperacionExp.kSuma, New TValue(_Cols.Total)))
-                .SetValue("Cierre_Redondeo", New TExpOperation(New TField("Cierre_Redondeo"), OperacionExp.kSuma, New TValue(_Cols.Redondeo)))
+                .SetValue("Cierre_Costo", New TExpOperation(New TField("Cierre_Costo"), OperacionExp.Suma, New TValue(_Cols.Costo)))
+                .SetValue("Cierre_Exento", New TExpOperation(New TField("Cierre_Exento"), OperacionExp.Suma, New TValue(_Cols.Exento)))
+                .SetValue("Cierre_Exento_Bruto", New TExpOperation(New TField("Cierre_Exento_Bruto"), OperacionExp.Suma, New TValue(_Cols.Exento_Bruto)))
+                .SetValue("Cierre_Gravado", New TExpOperation(New TField("Cierre_Gravado"), OperacionExp.Suma, New TValue(_Cols.Gravado)))
+                .SetValue("Cierre_Gravado_Bruto", New TExpOperation(New TField("Cierre_Gravado_Bruto"), OperacionExp.Suma, New TValue(_Cols.Gravado_Bruto)))
+                .SetValue("Cierre_Subtotal", New TExpOperation(New TField("Cierre_Subtotal"), OperacionExp.Suma, New TValue(_Cols.Subtotal)))
+                .SetValue("Cierre_Descuento", New TExpOperation(New TField("Cierre_Descuento"), OperacionExp.Suma, New TValue(_Cols.Descuento)))
+                .SetValue("Cierre_Impuesto", New TExpOperation(New TField("Cierre_Impuesto"), OperacionExp.Suma, New TValue(_Cols.Impuesto)))
+                .SetValue("Cierre_Gasto", New TExpOperation(New TField("Cierre_Gasto"), OperacionExp.Suma, New TValue(_Cols.Gasto)))
+                .SetValue("Cierre_Servicio", New TExpOperation(New TField("Cierre_Servicio"), OperacionExp.Suma, New TValue(_Cols.Servicio)))
+                .SetValue("Cierre_Total_Sin_Redondeo", New TExpOperation(New TField("Cierre_Total_Sin_Redondeo"), OperacionExp.Suma, New TValue(_Cols.Total_Sin_Redondeo)))
+                .SetValue("Cierre_Total", New TExpOperation(New TField("Cierre_Total"), OperacionExp.Suma, New TValue(_Cols.Total)))
+                .SetValue("Cierre_Redondeo", New TExpOperation(New TField("Cierre_Redondeo"), OperacionExp.Suma, New TValue(_Cols.Redondeo)))
 
 
                 ' Only these six payment methods are added to here. Puntos and CoPago, which
                 ' ListKey reads, keep whatever value they already hold.
-                .SetValue("Cierre_FP_Efectivo", New TExpOperation(New TField("Cierre_FP_Efectivo"), OperacionExp.kSuma, New TValue(_Cols.FP_Efectivo)))
-                .SetValue("Cierre_FP_Tarjeta", New TExpOperation(New TField("Cierre_FP_Tarjeta"), OperacionExp.kSuma, New TValue(_Cols.FP_Tarjeta)))
-                .SetValue("Cierre_FP_Cheque", New TExpOperation(New TField("Cierre_FP_Cheque"), OperacionExp.kSuma, New TValue(_Cols.FP_Cheque)))
-                .SetValue("Cierre_FP_Cupon", New TExpOperation(New TField("Cierre_FP_Cupon"), OperacionExp.kSuma, New TValue(_Cols.FP_Cupon)))
-                .SetValue("Cierre_FP_Monedero", New TExpOperation(New TField("Cierre_FP_Monedero"), OperacionExp.kSuma, New TValue(_Cols.FP_Monedero)))
-                .SetValue("Cierre_FP_NotaCredito", New TExpOperation(New TField("Cierre_FP_NotaCredito"), OperacionExp.kSuma, New TValue(_Cols.FP_NotaCredito)))
+                .SetValue("Cierre_FP_Efectivo", New TExpOperation(New TField("Cierre_FP_Efectivo"), OperacionExp.Suma, New TValue(_Cols.FP_Efectivo)))
+                .SetValue("Cierre_FP_Tarjeta", New TExpOperation(New TField("Cierre_FP_Tarjeta"), OperacionExp.Suma, New TValue(_Cols.FP_Tarjeta)))
+                .SetValue("Cierre_FP_Cheque", New TExpOperation(New TField("Cierre_FP_Cheque"), OperacionExp.Suma, New TValue(_Cols.FP_Cheque)))
+                .SetValue("Cierre_FP_Cupon", New TExpOperation(New TField("Cierre_FP_Cupon"), OperacionExp.Suma, New TValue(_Cols.FP_Cupon)))
+                .SetValue("Cierre_FP_Monedero", New TExpOperation(New TField("Cierre_FP_Monedero"), OperacionExp.Suma, New TValue(_Cols.FP_Monedero)))
+                .SetValue("Cierre_FP_NotaCredito", New TExpOperation(New TField("Cierre_FP_NotaCredito"), OperacionExp.Suma, New TValue(_Cols.FP_NotaCredito)))
 
                 ' All four keys are needed to reach a single closing. Dropping one would add these
                 ' amounts to every closing that matches the rest.
-                .Where(New TField("Emp_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("Suc_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("Caja_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Caja_id))
-                .Where(New TField("Cierre_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Cierre_id))
+                .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                .Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
 
                 If Not .Execute() Then
 
@@ -146,14 +146,14 @@ Partial Public Class TOperacionCaja
                 .Table = "Caja_Cierre"
 
 
-                .Where(New TField("Emp_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("Suc_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("Caja_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Caja_id))
+                .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
 
                 ' Usuario_id is also part of the filter, so the closing is deleted only when it
                 ' belongs to the user set in Col.
-                .Where(New TField("Usuario_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Usuario_id))
-                .Where(New TField("Cierre_id"), OperadoresFiltros.kIgual, New TValue(_Cols.Cierre_id))
+                .Where(New TField("Usuario_id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_id))
+                .Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
 
 
                 If .Execute Then

@@ -71,7 +71,7 @@ Partial Public Class TPreventa
             ' Articulo are dropped.
             QDetalle.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Lines are ordered by article name, not by Detalle_Id.
-            QDetalle.OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.ASC)
+            QDetalle.OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Ascendente)
 
             If QDetalle.Open Then
                 ' A fresh DataSet replaces any detail loaded before, and it holds only this one

@@ -96,7 +96,7 @@ Partial Public Class TPreventa
         pQuery.Selected(New TField("A", "Detalle_Total"))
         ' The dollar cost is recomputed from the branch's current cost, not read from the
         ' stored line. For example, a current cost of 5000 at a rate of 500 gives 10.
-        pQuery.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Dividir, New TValue(pTipoCambio), "Detalle_Costo_Unitario_Dolar"))
+        pQuery.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Div, New TValue(pTipoCambio), "Detalle_Costo_Unitario_Dolar"))
         pQuery.Selected(New TValue(pTipoCambio, "Detalle_Tipo_Cambio"))
         pQuery.Selected(New TField("A", "Detalle_Tiene_Serie"))
         pQuery.Selected(New TField("A", "Detalle_Precio_Original"))

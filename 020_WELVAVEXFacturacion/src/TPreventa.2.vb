@@ -65,7 +65,7 @@ Partial Public Class TPreventa
 
 
             If Param.Activo Then
-                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.In, New TConjunto("2,4"))
+                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("2,4"))
             Else
                 Q1.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(0))
             End If
@@ -73,13 +73,13 @@ Partial Public Class TPreventa
             If Param.TipoFiltro = TParam.No Then
                 Q1.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Si Then
-                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
-                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.FormatoFechaDB, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
 
             End If
 
-            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.DESC)
+            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Descendente)
 
             If Not Q1.Open Then
                 Metodos.Save_Msg(Me, Q1.MSG_Error, "List_Preventas_Tipificadas")
@@ -150,7 +150,7 @@ Partial Public Class TPreventa
 
 
             If Param.Activo Then
-                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.In, New TConjunto("2,4"))
+                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("2,4"))
             Else
                 Q1.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(0))
             End If
@@ -158,13 +158,13 @@ Partial Public Class TPreventa
             If Param.TipoFiltro = TParam.No Then
                 Q1.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Si Then
-                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
-                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.FormatoFechaDB, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
 
             End If
 
-            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.DESC)
+            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Descendente)
 
             If Not Q1.Open Then
                 Metodos.Save_Msg(Me, Q1.MSG_Error, "List_Preventas")
@@ -235,7 +235,7 @@ Partial Public Class TPreventa
 
             Q1.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField(CStr(Param.TipoDoc)))
             If Param.Activo Then
-                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.In, New TConjunto("2,4"))
+                Q1.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("2,4"))
             Else
                 Q1.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(0))
             End If
@@ -243,14 +243,14 @@ Partial Public Class TPreventa
             If Param.TipoFiltro = TParam.No Then
                 Q1.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Si Then
-                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Q1.Where(New TField("A", "Preventa_Cliente"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             Else
-                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.FormatoFechaDB, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
+                Q1.Where(New TDateTOString(New TField("A", "Preventa_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
 
             End If
 
 
-            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.DESC)
+            Q1.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Descendente)
 
             If Not Q1.Open Then
                 Metodos.Save_Msg(Me, Q1.MSG_Error, "List_Preventas")
@@ -291,9 +291,9 @@ Partial Public Class TPreventa
             SP.ResultData = True
 
             SP.SpName = "PV_Contador_Sucursal_Control"
-            SP.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            SP.Param(New TValue(pSucursal), TTipoParamSP.Entrada)
-            SP.Param(New TValue(pLlave), TTipoParamSP.Entrada)
+            SP.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            SP.Param(New TValue(pSucursal), TTipoParamSP.Input)
+            SP.Param(New TValue(pLlave), TTipoParamSP.Input)
 
             If Not SP.Execute Then
                 Throw New Exception(SP.MSG_Error)

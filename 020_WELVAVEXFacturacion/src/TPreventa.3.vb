@@ -136,7 +136,7 @@ Partial Public Class TPreventa
 
             _sql2.Where(New TField("A", "Detalle_Tiene_Serie"), OperadoresFiltros.Igual, New TValue(False))
 
-            _sql2.OrdenBy(New TField("A", "Detalle_Id"), TipoOrden.Asc)
+            _sql2.OrdenBy(New TField("A", "Detalle_Id"), TipoOrden.Ascendente)
 
             _union.AddSql(_sql)
             _union.AddSql(_sql2)
@@ -293,7 +293,7 @@ Partial Public Class TPreventa
 
             _sql2.Where(New TField("A", "Detalle_Tiene_Serie"), OperadoresFiltros.Igual, New TValue(False))
 
-            _sql2.OrdenBy(New TField("A", "Detalle_Id"), TipoOrden.Asc)
+            _sql2.OrdenBy(New TField("A", "Detalle_Id"), TipoOrden.Ascendente)
 
             _union.AddSql(_sql)
             _union.AddSql(_sql2)

@@ -484,7 +484,7 @@ Partial Public Class TPreventa
                 .Where(New TField("Preventa_Id"), TOperador.Igual, New TValue(Me._Cols.Preventa_Id))
                 ' Only rows whose current Estado is 3 or 2 are changed. RowAfected is not
                 ' checked, so matching no row still returns an empty string.
-                .Where(New TField("Estado"), TOperador.In, New TConjunto("3,2"))
+                .Where(New TField("Estado"), TOperador.En, New TConjunto("3,2"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -645,7 +645,7 @@ Partial Public Class TPreventa
             q.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
             If pPorTipoDoc Then q.Where(New TField("A", "TipoDoc_Id"), TOperador.Igual, New TValue(Me._Cols.TipoDoc_id))
             If pPreventa_Id > 0 Then q.Where(New TField("A", "Preventa_Id"), TOperador.Igual, New TValue(pPreventa_Id))
-            If pSoloPendientes Then q.Where(New TField("A", "Estado"), TOperador.In, New TConjunto("0,1"))
+            If pSoloPendientes Then q.Where(New TField("A", "Estado"), TOperador.En, New TConjunto("0,1"))
             q.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Ascendente)
             If q.Open Then
                 Me._Eof = q.RowCount <= 0

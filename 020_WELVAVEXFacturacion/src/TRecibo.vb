@@ -175,11 +175,11 @@ Public Class TRecibo
             ' so Record_Load only works on data loaded here.
             __Query.From(New TFrom("Factura_Encabezado", "A", True))
 
-            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            __Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            __Query.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            __Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            __Query.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             '----------------------------------------
             If __Query.Open Then
@@ -260,11 +260,11 @@ Public Class TRecibo
 
             __Query.From(New TFrom("Factura_Encabezado", "A", True))
 
-            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            __Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            __Query.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            __Query.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            __Query.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             ''----------------------------------------
             If __Query.Open Then
@@ -311,11 +311,11 @@ Public Class TRecibo
 
             __Query.From(New TFrom("Recibo", "A", True))
 
-            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
-            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            __Query.Where(New TField("A", "Recibo_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            __Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            __Query.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            __Query.Where(New TField("A", "Recibo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If __Query.Open Then
                 ' False means either that no row matched or that the query failed. Only the
@@ -597,13 +597,13 @@ Public Class TRecibo
 
                 __Update.SetValue("Apartado_Fec_Actualizacion", New TValue(__Fecha_Modificacion))
                 'Condiciones
-                __Update.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+                __Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 ' The filter uses TipoDoc_id = Tk_Apartado, so only a layaway document with the
                 ' same company, branch, register and document number is updated.
-                __Update.Where(New TField("TipoDoc_id"), OperadoresFiltros._Igual, New TValue(TTipoDoc.Tk_Apartado))
-                __Update.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                __Update.Where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                __Update.Where(New TField("Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+                __Update.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.Tk_Apartado))
+                __Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                __Update.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                __Update.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                 If __Update.Execute Then
                     Return True
@@ -618,11 +618,11 @@ Public Class TRecibo
                 ' than receiving a literal string.
                 __Update.SetValue("Apartado_Fec_Actualizacion", New TField("Getdate()"))
                 'Condiciones
-                __Update.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                __Update.Where(New TField("TipoDoc_id"), OperadoresFiltros._Igual, New TValue(TTipoDoc.Tk_Apartado))
-                __Update.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-                __Update.Where(New TField("Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-                __Update.Where(New TField("Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+                __Update.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                __Update.Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc.Tk_Apartado))
+                __Update.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                __Update.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                __Update.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
                 If __Update.Execute Then
                     Return True
@@ -656,10 +656,10 @@ Public Class TRecibo
             __Query.Selected(New TField("A", "Saldo_Anterior"))
             __Query.Selected(New TField("A", "Usuario_id"))
             __Query.From(New TFrom("Recibo", "A", True))
-            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            __Query.Where(New TField("A", "Suc_Documento"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            __Query.Where(New TField("A", "Caja_Documento"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            __Query.Where(New TField("A", "Documento_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            __Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            __Query.Where(New TField("A", "Suc_Documento"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            __Query.Where(New TField("A", "Caja_Documento"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            __Query.Where(New TField("A", "Documento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             __Query.OrdenBy(New TField("A", "Recibo_Fecha"), TipoOrden.Ascendente)
             If __Query.Open Then
                 _Eof = __Query.RowCount <= 0

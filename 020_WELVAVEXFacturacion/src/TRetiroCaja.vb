@@ -59,11 +59,11 @@ Public Class TRetiroCaja
             R_Query.Selected(New TField("A", "Tarjeta_id"))
             R_Query.Selected(New TField("A", "Tarjeta_Monto"))
             R_Query.From(New TFrom("Caja_Cierre_Retiro_Tarjetas", "A", True))
-            R_Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            R_Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            R_Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            R_Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-            R_Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+            R_Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            R_Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            R_Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            R_Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            R_Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
 
             If R_Query.Open Then
                 _Eof = (R_Query.RowCount <= 0)
@@ -212,19 +212,19 @@ Public Class TRetiroCaja
             Query.Selected(New TField("A", "TipoGasto_id"))
             Query.From(New TFrom("Caja_Cierre_Retiro", "A", True))
 
-            Query.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            Query.Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
-            Query.Where(New TField("Caja_id"), OperadoresFiltros.opIgual, New TValue(Param.Caja))
+            Query.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Query.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(Param.Caja))
 
             ' The filter is trimmed and compared without case. "CIERRE" narrows to the closing in
             ' Param.Id, and "FECHA" to an inclusive date range. Any other value lists every
             ' withdrawal of the register.
             Select Case Param.Filtro.ToUpper.Trim
                 Case "CIERRE"
-                    Query.Where(New TField("Cierre_id"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                    Query.Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 Case "FECHA"
-                    Query.Where(New TField("Retiro_Fecha"), OperadoresFiltros.opMayorIgual, New TValue(Param.FechaDesde))
-                    Query.Where(New TField("Retiro_Fecha"), OperadoresFiltros.opMenorIgual, New TValue(Param.FechaHasta))
+                    Query.Where(New TField("Retiro_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    Query.Where(New TField("Retiro_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 Case Else
 
             End Select
@@ -282,11 +282,11 @@ Public Class TRetiroCaja
             Query.Selected(New TField("A", "TipoGasto_id"))
             Query.From(New TFrom("Caja_Cierre_Retiro", "A", True))
 
-            Query.Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Query.Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Query.Where(New TField("Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            Query.Where(New TField("Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-            Query.Where(New TField("Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+            Query.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            Query.Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            Query.Where(New TField("Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then
@@ -347,10 +347,10 @@ Public Class TRetiroCaja
             Qry.Selected(New TField("A", "TGS_MontoMaximo", "Maximo"))
             Qry.Selected(New TField("A", "TGS_MontoAcumulado", "Acumulado"))
             Qry.From(New TFrom("Tipo_Gasto_X_Sucursal_Acumulado", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
-            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("A", "Periodo"), OperadoresFiltros.opIgual, New TValue(strPeriodo))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
+            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("A", "Periodo"), OperadoresFiltros.Igual, New TValue(strPeriodo))
 
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
@@ -362,9 +362,9 @@ Public Class TRetiroCaja
                     Qry = New TQuery(_Transaccion.Conexion)
                     Qry.Selected(New TField("A", "TGS_MontoMaximo", "Maximo"))
                     Qry.From(New TFrom("Tipo_Gasto_X_Sucursal", "A", True))
-                    Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                    Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
-                    Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
+                    Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                    Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
+                    Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
 
                     If Qry.Open Then
                         If Qry.RowCount > 0 Then
@@ -402,16 +402,16 @@ Public Class TRetiroCaja
 
             ' The left joins keep pending rows whose card or authorizer has no catalog entry;
             ' those rows get null names.
-            Dim JT As New TJoin(TTipoJoin.LeftJoin, "Tarjeta", "T", True)
+            Dim JT As New TJoin(TTipoJoin.Left, "Tarjeta", "T", True)
             With JT
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("T", "Emp_Id"))
-                .Where(New TField("A", "Tarjeta_Id"), OperadoresFiltros.opIgual, New TField("T", "Tarjeta_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("T", "Emp_Id"))
+                .Where(New TField("A", "Tarjeta_Id"), OperadoresFiltros.Igual, New TField("T", "Tarjeta_Id"))
             End With
 
-            Dim JA As New TJoin(TTipoJoin.LeftJoin, "Autorizador_Tarjeta", "AT", True)
+            Dim JA As New TJoin(TTipoJoin.Left, "Autorizador_Tarjeta", "AT", True)
             With JA
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("AT", "Emp_Id"))
-                .Where(New TField("A", "Autorizador_id"), OperadoresFiltros.opIgual, New TField("AT", "Autorizador_id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AT", "Emp_Id"))
+                .Where(New TField("A", "Autorizador_id"), OperadoresFiltros.Igual, New TField("AT", "Autorizador_id"))
             End With
 
             Dim Qry As New TQuery(_Transaccion.Conexion)
@@ -432,12 +432,12 @@ Public Class TRetiroCaja
             Qry.From(JT)
             Qry.From(JA)
 
-            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            Qry.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
+            Qry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            Qry.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
             ' Retiro_id 0 marks automatic card amounts not yet tied to a withdrawal.
-            Qry.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(0))
+            Qry.Where(New TField("A", "Retiro_id"), OperadoresFiltros.Igual, New TValue(0))
 
             If Qry.Open Then
                 _Eof = (Qry.RowCount <= 0)
@@ -504,10 +504,10 @@ Public Class TRetiroCaja
 
         Query.Selected(New TMax(New TField("A", "Retiro_id"), "Maximo"))
         Query.From(New TFrom("Caja_Cierre_Retiro", "A", True))
-        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-        Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-        Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-        Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
+        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+        Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+        Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
 
         If Query.Open Then
             If IsDBNull(Query.Data.Rows(0).Item("Maximo")) Then
@@ -530,11 +530,11 @@ Public Class TRetiroCaja
 
         Query.Selected(New TMax(New TField("A", "Retiro_id"), "Maximo"))
         Query.From(New TFrom("Caja_Cierre_Retiro", "A", True))
-        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-        Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-        Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-        Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-        Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opMayorIgual, New TValue(100))
+        Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+        Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+        Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+        Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.MayorOIgual, New TValue(100))
 
         If Query.Open Then
             If IsDBNull(Query.Data.Rows(0).Item("Maximo")) Then
@@ -561,25 +561,25 @@ Public Class TRetiroCaja
             With Qr
                 .Selected(New TField("Retiro_Id"))
                 .From(New TFrom("Caja_Cierre_Retiro", True))
-                .Where(New TField("Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-                .Where(New TField("Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-                .Where(New TField("Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
-                .Where(New TField("Operacion_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Operacion_id))
-                .Where(New TField("Usuario_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Usuario_id))
-                .Where(New TField("Retiro_Fecha"), OperadoresFiltros.opIgual, New TValue(_Cols.Fecha))
-                .Where(New TField("Retiro_Usuario_Autoriza"), OperadoresFiltros.opIgual, New TValue(_Cols.Usuario_Autoriza))
-                .Where(New TField("Retiro_Efectivo"), OperadoresFiltros.opIgual, New TValue(_Cols.Efectivo))
-                .Where(New TField("Retiro_MonedaExt"), OperadoresFiltros.opIgual, New TValue(_Cols.MonedaExt))
-                .Where(New TField("Retiro_Cheque"), OperadoresFiltros.opIgual, New TValue(_Cols.Cheque))
-                .Where(New TField("Retiro_Tarjeta"), OperadoresFiltros.opIgual, New TValue(_Cols.Tarjeta))
-                .Where(New TField("Retiro_Monedero"), OperadoresFiltros.opIgual, New TValue(_Cols.Monedero))
-                .Where(New TField("Retiro_Cupon"), OperadoresFiltros.opIgual, New TValue(_Cols.Cupon))
-                .Where(New TField("Retiro_NotaCredito"), OperadoresFiltros.opIgual, New TValue(_Cols.NotaCredito))
-                .Where(New TField("Retiro_FondoCaja"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_FondoCaja))
-                .Where(New TField("Retiro_Tipo"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_Tipo))
-                .Where(New TField("TipoGasto_id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
+                .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                .Where(New TField("Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+                .Where(New TField("Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
+                .Where(New TField("Operacion_id"), OperadoresFiltros.Igual, New TValue(_Cols.Operacion_id))
+                .Where(New TField("Usuario_id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_id))
+                .Where(New TField("Retiro_Fecha"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha))
+                .Where(New TField("Retiro_Usuario_Autoriza"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Autoriza))
+                .Where(New TField("Retiro_Efectivo"), OperadoresFiltros.Igual, New TValue(_Cols.Efectivo))
+                .Where(New TField("Retiro_MonedaExt"), OperadoresFiltros.Igual, New TValue(_Cols.MonedaExt))
+                .Where(New TField("Retiro_Cheque"), OperadoresFiltros.Igual, New TValue(_Cols.Cheque))
+                .Where(New TField("Retiro_Tarjeta"), OperadoresFiltros.Igual, New TValue(_Cols.Tarjeta))
+                .Where(New TField("Retiro_Monedero"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero))
+                .Where(New TField("Retiro_Cupon"), OperadoresFiltros.Igual, New TValue(_Cols.Cupon))
+                .Where(New TField("Retiro_NotaCredito"), OperadoresFiltros.Igual, New TValue(_Cols.NotaCredito))
+                .Where(New TField("Retiro_FondoCaja"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_FondoCaja))
+                .Where(New TField("Retiro_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_Tipo))
+                .Where(New TField("TipoGasto_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
             End With
 
             If Qr.Open Then
@@ -621,10 +621,10 @@ Public Class TRetiroCaja
             Qry.Selected(New TField("A", "TGS_MontoMaximo", "Maximo"))
             Qry.Selected(New TField("A", "TGS_MontoAcumulado", "Acumulado"))
             Qry.From(New TFrom("Tipo_Gasto_X_Sucursal_Acumulado", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
-            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Qry.Where(New TField("A", "Periodo"), OperadoresFiltros.opIgual, New TValue(strPeriodo))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
+            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Qry.Where(New TField("A", "Periodo"), OperadoresFiltros.Igual, New TValue(strPeriodo))
 
             If Qry.Open Then
                 If Qry.RowCount > 0 Then
@@ -636,9 +636,9 @@ Public Class TRetiroCaja
                     Qry = New TQuery(_Transaccion.Conexion)
                     Qry.Selected(New TField("A", "TGS_MontoMaximo", "Maximo"))
                     Qry.From(New TFrom("Tipo_Gasto_X_Sucursal", "A", True))
-                    Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                    Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
-                    Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
+                    Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                    Qry.Where(New TField("A", "TipoGasto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
+                    Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
 
                     If Qry.Open Then
                         If Qry.RowCount > 0 Then
@@ -688,12 +688,12 @@ Public Class TRetiroCaja
                 .Table = "Tipo_Gasto_X_Sucursal_Acumulado"
                 ' The increase is written as TGS_MontoAcumulado plus the amount, so the database
                 ' adds to the stored value instead of overwriting it with the figure read above.
-                .SetValue("TGS_MontoAcumulado", New TExpOperation(New TField("TGS_MontoAcumulado"), OperacionExp.OpAdd, New TValue(MontoRetiroDiv)))
+                .SetValue("TGS_MontoAcumulado", New TExpOperation(New TField("TGS_MontoAcumulado"), OperacionExp.Suma, New TValue(MontoRetiroDiv)))
                 .SetValue("TGS_Fec_Actualizacion", New TValue(Now))
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("TipoGasto_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.TipoGasto_id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("Periodo"), OperadoresFiltros.opIgual, New TValue(strPeriodo))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("TipoGasto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoGasto_id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("Periodo"), OperadoresFiltros.Igual, New TValue(strPeriodo))
             End With
 
             If Not ItmUpdate.Execute Then
@@ -932,11 +932,11 @@ Public Class TRetiroCaja
             Dim QryDelete As New TDelete(_Transaccion.Conexion)
             With QryDelete
                 .Table = "Caja_Cierre_Retiro_Tarjetas_Auto"
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("Caja_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-                .Where(New TField("Cierre_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-                .Where(New TField("Retiro_Id"), OperadoresFiltros.opIgual, New TValue(0))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                .Where(New TField("Cierre_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+                .Where(New TField("Retiro_Id"), OperadoresFiltros.Igual, New TValue(0))
 
                 If Not .Execute() Then
                     Throw New System.Exception(.MSG_Error)
@@ -1016,13 +1016,13 @@ Public Class TRetiroCaja
 
             ' The catalog join is an inner one, so a stored row whose Moneda_id has no Moneda
             ' entry for the company is left out of the result.
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            Query.Where(New TField("A", "Moneda_id"), OperadoresFiltros.opIgual, New TField("B", "Moneda_Id"))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Query.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TField("B", "Moneda_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
             Query.OrdenBy(New TField("B", "Moneda_Nombre"))
 
             If Query.Open Then
@@ -1061,13 +1061,13 @@ Public Class TRetiroCaja
 
             ' As with currencies, a card row whose Tarjeta_id is missing from the Tarjeta catalog
             ' is left out.
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            Query.Where(New TField("A", "Tarjeta_id"), OperadoresFiltros.opIgual, New TField("B", "Tarjeta_Id"))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Query.Where(New TField("A", "Tarjeta_id"), OperadoresFiltros.Igual, New TField("B", "Tarjeta_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
             Query.OrdenBy(New TField("B", "Tarjeta_Nombre"))
 
             If Query.Open Then
@@ -1102,15 +1102,15 @@ Public Class TRetiroCaja
             Query.From(New TFrom("Caja_Cierre_Retiro_Cheques", "A", True))
             Query.From(New TFrom("Banco", "B", True))
 
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             ' Cheque_id holds a bank id: it is matched to Banco.Banco_Id, and the bank name comes
             ' back as Cheque_Nombre.
-            Query.Where(New TField("A", "Cheque_id"), OperadoresFiltros.opIgual, New TField("B", "Banco_Id"))
-            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+            Query.Where(New TField("A", "Cheque_id"), OperadoresFiltros.Igual, New TField("B", "Banco_Id"))
+            Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            Query.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            Query.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+            Query.Where(New TField("A", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+            Query.Where(New TField("A", "Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
             Query.OrdenBy(New TField("B", "Banco_Nombre"))
 
             If Query.Open Then
@@ -1138,14 +1138,14 @@ Public Class TRetiroCaja
 
         Try
 
-            Dim JB As New TJoin(TTipoJoin.InnerJoin, "Caja_Cierre_Retiro_Denom", "B", True)
+            Dim JB As New TJoin(TTipoJoin.Inner, "Caja_Cierre_Retiro_Denom", "B", True)
             With JB
-                .Where(New TField("B", "Denominacion_id"), OperadoresFiltros.opIgual, New TField("A", "Denominacion_id"))
-                .Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_id))
-                .Where(New TField("B", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_id))
-                .Where(New TField("B", "Caja_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Caja_id))
-                .Where(New TField("B", "Cierre_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Cierre_id))
-                .Where(New TField("B", "Retiro_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Retiro_id))
+                .Where(New TField("B", "Denominacion_id"), OperadoresFiltros.Igual, New TField("A", "Denominacion_id"))
+                .Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                .Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                .Where(New TField("B", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_id))
+                .Where(New TField("B", "Cierre_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cierre_id))
+                .Where(New TField("B", "Retiro_id"), OperadoresFiltros.Igual, New TValue(_Cols.Retiro_id))
             End With
 
             Dim Query As New TQuery(_Transaccion.Conexion)
@@ -1165,7 +1165,7 @@ Public Class TRetiroCaja
             Query.From(New TFrom("Denominacion", "A", True))
             Query.From(JB)
             ' Highest denomination value first.
-            Query.OrdenBy("A", "Denominacion_Valor", TipoOrden.Desc)
+            Query.OrdenBy("A", "Denominacion_Valor", TipoOrden.Descendente)
 
             If Query.Open Then
                 _Eof = (Query.RowCount <= 0)

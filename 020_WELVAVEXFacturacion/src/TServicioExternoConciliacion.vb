@@ -253,7 +253,7 @@ Public Class TServicioExternoConciliacion
             ' exchange rate; any other value passes pMonto unchanged. For example, pMonto 5200
             ' at rate 520 gives 10. A rate of 0 on such a row makes SQL Server raise a
             ' divide-by-zero error.
-            Dim Expr_Monto As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Factura_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Factura_Moneda_Tipo_Cambio"))
             Dim Case_Monto As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto.AddWhen(New TValue(2), Expr_Monto)
@@ -287,18 +287,18 @@ Public Class TServicioExternoConciliacion
                     .Where(New TField("A", "rCodigoRespuesta"), , New TValue("00"))
                     .Where(New TField("", "Substring(A.NumAutorizacion, 1, CharIndex('|', A.NumAutorizacion) - 1)"), , New TField("B", "Conciliacion_Trans_Proveedor"))
                 Else
-                    .Where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(0))
                     .Where(New TField("A", "Factura_Servicio_Externo"), , New TField("B", "Factura_Servicio_Externo"))
                 End If
                 ' Half-open window of one day, from FechaDesde up to but not including
                 ' FechaDesde plus 24 hours. FechaDesde is used with any time part it carries,
                 ' unlike the local queries below, which first cut it to midnight.
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(pParam.FechaDesde.AddDays(1)))
             End With
 
 
-            Dim Expr_Monto2 As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Factura_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto2 As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Factura_Moneda_Tipo_Cambio"))
             Dim Case_Monto2 As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto2.AddWhen(New TValue(2), Expr_Monto2)
@@ -324,16 +324,16 @@ Public Class TServicioExternoConciliacion
                     .Where(New TField("A", "rCodigoRespuesta"), , New TValue("00"))
                     .Where(New TField("", "Substring(A.NumAutorizacion, 1, CharIndex('|', A.NumAutorizacion) - 1)"), , New TField("B", "Conciliacion_Trans_Proveedor"))
                 Else
-                    .Where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("A", "Factura_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(0))
                     .Where(New TField("A", "Factura_Servicio_Externo"), , New TField("B", "Factura_Servicio_Externo"))
                 End If
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(pParam.FechaDesde.AddDays(1)))
             End With
 
             ' Receipts divide by Recibo_Moneda_Tipo_Cambio instead of the invoice exchange
             ' rate. The currency rule is otherwise the same.
-            Dim Expr_Monto3 As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Recibo_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto3 As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Recibo_Moneda_Tipo_Cambio"))
             Dim Case_Monto3 As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto3.AddWhen(New TValue(2), Expr_Monto3)
@@ -359,11 +359,11 @@ Public Class TServicioExternoConciliacion
                     .Where(New TField("A", "rCodigoRespuesta"), , New TValue("00"))
                     .Where(New TField("", "Substring(A.NumAutorizacion, 1, CharIndex('|', A.NumAutorizacion) - 1)"), , New TField("B", "Conciliacion_Trans_Proveedor"))
                 Else
-                    .Where(New TField("A", "Recibo_Servicio_Externo"), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("A", "Recibo_Servicio_Externo"), OperadoresFiltros.Diferente, New TValue(0))
                     .Where(New TField("A", "Recibo_Servicio_Externo"), , New TField("B", "Factura_Servicio_Externo"))
                 End If
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+                .Where(New TField("B", "Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(pParam.FechaDesde.AddDays(1)))
             End With
 
             Dim str_union As New TUnion(_Transaccion.Conexion)
@@ -395,8 +395,8 @@ Public Class TServicioExternoConciliacion
                 ' per company.
                 .Where(New TField("S", "Emp_Id"), , New TField("T", "Empresa"))
                 .Where(New TField("S", "Autorizador_Id"), , New TValue(pParam.Autorizador))
-                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(pParam.FechaDesde))
-                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(pParam.FechaDesde.AddDays(1)))
+                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+                .Where(New TField("S", "Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(pParam.FechaDesde.AddDays(1)))
 
                 ' Must use the same key as the filters in the three queries above: the
                 ' authorization prefix for authorizer 13, and the external invoice number
@@ -404,7 +404,7 @@ Public Class TServicioExternoConciliacion
                 If pParam.Autorizador = 13 Then
                     .Where(New TField("S", "Conciliacion_Trans_Proveedor"), , New TField("T", "Autorizacion"))
                 Else
-                    .Where(New TField("S", "Factura_Servicio_Externo"), OperadoresFiltros.Igual_Que, New TField("T", "Servicio_Externo"))
+                    .Where(New TField("S", "Factura_Servicio_Externo"), OperadoresFiltros.Igual, New TField("T", "Servicio_Externo"))
                 End If
 
                 If Not .Execute Then
@@ -420,7 +420,7 @@ Public Class TServicioExternoConciliacion
             Dim Iif_Concil_Mensaje As New TCase(New TField("A", "rCodigoRespuesta"), New TField("A", "Mensaje"), "Conciliacion_Mensaje")
             Iif_Concil_Mensaje.AddWhen(New TValue("00"), New TValue(""))
 
-            Dim Expr_Monto_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Factura_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Factura_Moneda_Tipo_Cambio"))
             Dim Case_Monto_Inserts As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto_Inserts.AddWhen(New TValue(2), Expr_Monto_Inserts)
@@ -452,8 +452,8 @@ Public Class TServicioExternoConciliacion
                 .Where(New TField("A", "Autorizador_Id"), , New TValue(pParam.Autorizador))
                 ' Format followed by CDate drops the time part, so the window runs from
                 ' midnight of FechaDesde to midnight of the next day.
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Mayor_Igual_Que, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor_Que, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
                 ' The condition is split across two field names so that the builder's equality
                 ' sign falls between A.rCodigoRespuesta and '00'. Joined, it reads
                 ' ((((rCodigoRespuesta = '00' OR rCodigoRespuesta = '0') AND
@@ -499,7 +499,7 @@ Public Class TServicioExternoConciliacion
 
             ' Same currency rule as above, dividing by the ticket detail's
             ' Factura_Moneda_Tipo_Cambio.
-            Dim Expr_Monto2_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Factura_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto2_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Factura_Moneda_Tipo_Cambio"))
             Dim Case_Monto2_Inserts As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto2_Inserts.AddWhen(New TValue(2), Expr_Monto2_Inserts)
@@ -524,8 +524,8 @@ Public Class TServicioExternoConciliacion
                 .From(New TFrom("Ticket_Encabezado", "B"))
                 .Where(New TField("A", "Emp_Id"), , New TValue(pParam.Empresa))
                 .Where(New TField("A", "Autorizador_Id"), , New TValue(pParam.Autorizador))
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Mayor_Igual_Que, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor_Que, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
                 ' Same split condition as for invoices. Keep it identical in all three local
                 ' queries so tickets, invoices and receipts are copied under the same rules.
                 .Where(New TField("((((A.rCodigoRespuesta"), , New TField("'00' OR A.rCodigoRespuesta = '0') AND A.Servicio_Recibo_Estado <> 'RE') OR A.Mensaje = 'TimeOut' OR A.pTipoMensaje = 1))"))
@@ -565,7 +565,7 @@ Public Class TServicioExternoConciliacion
 
             End With
 
-            Dim Expr_Monto3_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Division, New TField("A", "Recibo_Moneda_Tipo_Cambio"))
+            Dim Expr_Monto3_Inserts As New TExpOperation(New TField("A", "pMonto"), OperacionExp.Div, New TField("A", "Recibo_Moneda_Tipo_Cambio"))
             Dim Case_Monto3_Inserts As New TCase(New TField("A", "Servicio_Recibo_Moneda"), New TField("A", "pMonto"), "Monto")
 
             Case_Monto3_Inserts.AddWhen(New TValue(2), Expr_Monto3_Inserts)
@@ -591,8 +591,8 @@ Public Class TServicioExternoConciliacion
                 .From(New TFrom("CxC_Recibo", "B"))
                 .Where(New TField("A", "Emp_Id"), , New TValue(pParam.Empresa))
                 .Where(New TField("A", "Autorizador_Id"), , New TValue(pParam.Autorizador))
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Mayor_Igual_Que, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
-                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor_Que, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
+                .Where(New TField("A", "FechaTransaccion"), OperadoresFiltros.Menor, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
                 ' Same split condition again. Any change to the rule has to be made in all
                 ' three copies.
                 .Where(New TField("((((A.rCodigoRespuesta"), , New TField("'00' OR A.rCodigoRespuesta = '0') AND A.Servicio_Recibo_Estado <> 'RE') OR A.Mensaje = 'TimeOut' OR A.pTipoMensaje = 1))"))
@@ -660,8 +660,8 @@ Public Class TServicioExternoConciliacion
                 .Where(New TField("Autorizador_Id"), , New TValue(pParam.Autorizador))
                 ' Dates are cut to midnight, so the whole calendar day is removed regardless
                 ' of the time in FechaDesde.
-                .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
-                .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
+                .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
+                .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
 
                 If .Execute() Then
 
@@ -671,8 +671,8 @@ Public Class TServicioExternoConciliacion
 
                         .Where(New TField("Emp_Id"), , New TValue(pParam.Empresa))
                         .Where(New TField("Autorizador_Id"), , New TValue(pParam.Autorizador))
-                        .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Mayor_Igual_Que, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
-                        .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Menor_Que, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
+                        .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.MayorOIgual, New TValue(CDate(Format(pParam.FechaDesde, "yyyy-MM-dd"))))
+                        .Where(New TField("Conciliacion_FechaHora"), OperadoresFiltros.Menor, New TValue(CDate(Format(pParam.FechaDesde.AddDays(1), "yyyy-MM-dd"))))
 
                         If .Execute() Then
                             Return True

@@ -96,7 +96,7 @@ Public Class TSincronizacion
         Try
 
             Dim _Q_Tablas As New TQuery(_Conexion)
-            Dim _J_Caja As New TJoin(TTipoJoin.LeftJoin, "PV_Sincroniza_Tablas_Caja", "B", True)
+            Dim _J_Caja As New TJoin(TTipoJoin.Left, "PV_Sincroniza_Tablas_Caja", "B", True)
             With _J_Caja
                 .Where(New TField("A", "Tabla_Nombre"), OperadoresFiltros.Igual, New TField("B", "Tabla_Nombre"))
                 .Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
@@ -1117,7 +1117,7 @@ Public Class TSincronizacion
         ' Alias B here is Articulo. Branches that add this join put their own second and third
         ' tables under C and D so the aliases don't collide. Branches that use B for a branch
         ' table never add this join.
-        Dim _J_ListaPrecios As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B", True)
+        Dim _J_ListaPrecios As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
         With _J_ListaPrecios
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
@@ -1190,7 +1190,7 @@ Public Class TSincronizacion
 
             ' Rows are limited to the one warehouse in _Bodega_id on every pass, not only on a
             ' first sync.
-            Dim _J_Bodega As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "AxB", True)
+            Dim _J_Bodega As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
             With _J_Bodega
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
                 .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
@@ -1242,7 +1242,7 @@ Public Class TSincronizacion
         ElseIf pTable = "Descuento_Venta_Articulo" Then
 
             ' The branch table uses alias C here because B is taken by the Articulo join.
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "C", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "C", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("C", "Descuento_Id"))
@@ -1256,7 +1256,7 @@ Public Class TSincronizacion
 
                 ' On a first sync the discount header is joined as D, so its end date can exclude
                 ' expired discounts.
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1275,7 +1275,7 @@ Public Class TSincronizacion
 
             ' Here B is the branch table, and this branch never adds the Articulo join, so no
             ' article filter applies even on a first sync.
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1288,7 +1288,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
 
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1299,7 +1299,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Categoria" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1311,7 +1311,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1322,7 +1322,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Cliente" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1335,7 +1335,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1346,7 +1346,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Departamento" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1359,7 +1359,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
 
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1370,7 +1370,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Marca_Comercial" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1382,7 +1382,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1393,7 +1393,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Proveedor" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1405,7 +1405,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1416,7 +1416,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Descuento_Venta_Tarjetas" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("B", "Descuento_Id"))
@@ -1428,7 +1428,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Descuento As New TJoin(TTipoJoin.LeftJoin, "Descuento_Venta", "D", True)
+                Dim _J_Descuento As New TJoin(TTipoJoin.Left, "Descuento_Venta", "D", True)
                 With _J_Descuento
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TField("D", "Descuento_Id"))
@@ -1475,7 +1475,7 @@ Public Class TSincronizacion
 
             ' Coupons are limited to those with a Promocion_Cupon_Sucursal row for this company
             ' and branch. On a first sync the coupon end date is also checked.
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
@@ -1496,7 +1496,7 @@ Public Class TSincronizacion
 
             ' C is the coupon-to-branch link, because B is used by the Articulo join on a first
             ' sync.
-            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "C", True)
+            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Cupon_Sucursal", "C", True)
             With _J_Cupon_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("C", "Promocion_Cupon_Id"))
@@ -1508,7 +1508,7 @@ Public Class TSincronizacion
                 _Q_Datos.From(_J_ListaPrecios)
                 _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-                Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
+                Dim _J_Cupon As New TJoin(TTipoJoin.Left, "Promocion_Cupon", "D", True)
                 With _J_Cupon
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
@@ -1524,7 +1524,7 @@ Public Class TSincronizacion
         ElseIf pTable = "Promocion_Cupon_Cliente" Then
 
 
-            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
+            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Cupon_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
@@ -1537,7 +1537,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
 
-                Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
+                Dim _J_Cupon As New TJoin(TTipoJoin.Left, "Promocion_Cupon", "D", True)
                 With _J_Cupon
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
@@ -1548,7 +1548,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Promocion_Cupon_Tipo_Cliente" Then
 
-            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon_Sucursal", "B", True)
+            Dim _J_Cupon_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Cupon_Sucursal", "B", True)
             With _J_Cupon_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Cupon_Id"))
@@ -1560,7 +1560,7 @@ Public Class TSincronizacion
             _Q_Datos.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Emp_id))
             _Q_Datos.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Suc_id))
             If _FechaUltimaSinc = CDate("1900/01/01") Then
-                Dim _J_Cupon As New TJoin(TTipoJoin.LeftJoin, "Promocion_Cupon", "D", True)
+                Dim _J_Cupon As New TJoin(TTipoJoin.Left, "Promocion_Cupon", "D", True)
                 With _J_Cupon
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "Promocion_Cupon_Id"), OperadoresFiltros.Igual, New TField("D", "Promocion_Cupon_Id"))
@@ -1571,7 +1571,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Promocion_Diaria" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Diaria_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Diaria_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
@@ -1590,7 +1590,7 @@ Public Class TSincronizacion
         ElseIf pTable = "Promocion_Volumen" Then
 
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
@@ -1610,7 +1610,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Promocion_Volumen_Rango" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
@@ -1624,7 +1624,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Promocion_Volumen_Cliente" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
@@ -1638,7 +1638,7 @@ Public Class TSincronizacion
 
         ElseIf pTable = "Promocion_Volumen_Tipo_Cliente" Then
 
-            Dim _J_Sucursal As New TJoin(TTipoJoin.LeftJoin, "Promocion_Volumen_Sucursal", "B", True)
+            Dim _J_Sucursal As New TJoin(TTipoJoin.Left, "Promocion_Volumen_Sucursal", "B", True)
             With _J_Sucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Promocion_Id"), OperadoresFiltros.Igual, New TField("B", "Promocion_Id"))
@@ -1689,7 +1689,7 @@ Public Class TSincronizacion
                 _Q_Datos.From(_J_ListaPrecios)
                 _Q_Datos.Where(New TField("B", "Articulo_Activo_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
-                Dim _J_Encab As New TJoin(TTipoJoin.LeftJoin, "PV_Lista_Precios_Encabezado", "D", True)
+                Dim _J_Encab As New TJoin(TTipoJoin.Left, "PV_Lista_Precios_Encabezado", "D", True)
                 With _J_Encab
                     .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                     .Where(New TField("A", "ListaP_Id"), OperadoresFiltros.Igual, New TField("D", "ListaP_Id"))

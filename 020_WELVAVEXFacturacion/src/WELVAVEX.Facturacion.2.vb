@@ -76,7 +76,7 @@ Partial Public Class TFactura
 
                     .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
                     .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
-                    .OrdenBy("F", "Factura_Fecha", TipoOrden.Asc)
+                    .OrdenBy("F", "Factura_Fecha", TipoOrden.Ascendente)
                 End With
                 If MQC.Open = True Then
                     If MQC.RowCount > 0 Then
@@ -137,7 +137,7 @@ Partial Public Class TFactura
                 .Selected(New TField("A", "Emp_Id"))
                 .From(New TFrom("Factura_Detalle_Pendiente_Entrega", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.In, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))

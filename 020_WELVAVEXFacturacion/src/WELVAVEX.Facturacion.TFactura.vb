@@ -44,7 +44,7 @@ Partial Public Class TFactura
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
                 ' Every query in this method filters on the same TipoDoc_Id set. Keep them in
                 ' step, or the existence check and the detail load could disagree.
-                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.selcAlguno, New TConjunto("1,4"))
+                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.igual, New TValue(_Cols.Caja_Id))
                 .Where(New TField("A", "Factura_Id"), OperadoresFiltros.igual, New TValue(_Cols.Factura_Id))
@@ -89,7 +89,7 @@ Partial Public Class TFactura
                         ' External-service articles are never loaded for a voucher or delivery.
                         .Where(New TField("F", "Articulo_Servicio_Externo"), OperadoresFiltros.igual, New TValue(0))
                         .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
-                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.selcAlguno, New TConjunto("1,4"))
+                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                         .Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
                         .Where(New TField("A", "Caja_Id"), OperadoresFiltros.igual, New TValue(_Cols.Caja_Id))
                         .Where(New TField("A", "Factura_Id"), OperadoresFiltros.igual, New TValue(_Cols.Factura_Id))
@@ -115,7 +115,7 @@ Partial Public Class TFactura
                         .Selected(New TField("A", "Emp_Id"))
                         .From(New TFrom("Ticket_Encabezado", "A", True))
                         .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
-                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.selcAlguno, New TConjunto("1,4"))
+                        .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                         .Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
                         .Where(New TField("A", "Caja_Id"), OperadoresFiltros.igual, New TValue(_Cols.Caja_Id))
                         .Where(New TField("A", "Factura_Id"), OperadoresFiltros.igual, New TValue(_Cols.Factura_Id))
@@ -152,7 +152,7 @@ Partial Public Class TFactura
                                 .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_Id"))
                                 .Where(New TField("F", "Articulo_Servicio_Externo"), OperadoresFiltros.igual, New TValue(0))
                                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Cols.Emp_Id))
-                                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.selcAlguno, New TConjunto("1,4"))
+                                .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,4"))
                                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TValue(_Cols.Suc_Id))
                                 .Where(New TField("A", "Caja_Id"), OperadoresFiltros.igual, New TValue(_Cols.Caja_Id))
                                 .Where(New TField("A", "Factura_Id"), OperadoresFiltros.igual, New TValue(_Cols.Factura_Id))

@@ -69,13 +69,13 @@ Partial Public Class TFactura
             Q_JF.From(New TFrom("Ticket_Encabezado", "A", True))
 
             '--Where
-            Q_JF.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q_JF.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(TTipoDoc._FACTURA))
-            Q_JF.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q_JF.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(Param.Caja))
-            Q_JF.Where(New TField("A", "Cierre_Id"), OperadoresFiltros._Igual, New TValue(Param.Cierre_Id))
+            Q_JF.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q_JF.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(TTipoDoc._FACTURA))
+            Q_JF.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q_JF.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Param.Caja))
+            Q_JF.Where(New TField("A", "Cierre_Id"), OperadoresFiltros.Igual, New TValue(Param.Cierre_Id))
             ' Only tickets of quick-sale origin belong to this list.
-            Q_JF.Where(New TField("A", "Factura_Origen"), OperadoresFiltros._Igual, New TValue("EX"))
+            Q_JF.Where(New TField("A", "Factura_Origen"), OperadoresFiltros.Igual, New TValue("EX"))
 
             If Q_JF.Open Then
 
@@ -133,21 +133,21 @@ Partial Public Class TFactura
 
             ' Left join so documents with no return yet are still listed. Their balance falls back
             ' to Factura_Total.
-            Dim _tbjoin As New TJoin(TTipoJoin._Left, "Factura_Devolucion", "C", True)
+            Dim _tbjoin As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "C", True)
 
             ' Balance to return: the saved return balance, or the full total when no return row
             ' matched. Total 100 with no return row gives 100; a return row with balance 40 gives
             ' 40.
             Dim Saldo As New TIsNull(New TField("C", "Devolucion_Saldo"), New TField("A", "Factura_Total"), "Devolucion_Saldo")
 
-            _tbjoin.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            _tbjoin.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("A", "TipoDoc_id"))
-            _tbjoin.Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            _tbjoin.Where(New TField("C", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
+            _tbjoin.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _tbjoin.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
+            _tbjoin.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            _tbjoin.Where(New TField("C", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
             ' This sits in the join condition, so a return row with Devolucion_Id 0 supplies no
             ' balance, and the document still appears.
-            _tbjoin.Where(New TField("C", "Devolucion_Id"), OperadoresFiltros._Diferente, New TValue(0))
-            _tbjoin.Where(New TField("C", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
+            _tbjoin.Where(New TField("C", "Devolucion_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            _tbjoin.Where(New TField("C", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
 
 
             Dim Q_D As New TQuery(_Transaccion.Conexion)
@@ -204,23 +204,23 @@ Partial Public Class TFactura
             Q_D.From(New TFrom("Factura_Encabezado", "A", True))
             Q_D.From(_tbjoin)
 
-            Q_D.Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q_D.Where(New TField("S", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
+            Q_D.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q_D.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
-            Q_D.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("S", "Emp_Id"))
+            Q_D.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             ' Both sales and returns are listed.
-            Q_D.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._In, New TConjunto(CStr(TTipoDoc._FACTURA) + "," + CStr(TTipoDoc._DEVOLUCION)))
+            Q_D.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc._FACTURA) + "," + CStr(TTipoDoc._DEVOLUCION)))
 
-            Q_D.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
+            Q_D.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' TParam._ID looks up one document number. Any other filter type falls back to the
             ' date lookup.
             If Param.TipoFiltro = TParam._ID Then
-                Q_D.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Q_D.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
-                ' Matches a single day, compared as text in FormatoFechas._SIMPLE.
+                ' Matches a single day, compared as text in FormatoFechas.YYYYMMdd.
                 ' Param.FechaDesde must be in that same format, and no date range applies.
-                Q_D.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas._SIMPLE, ""), OperadoresFiltros._Igual, New TValue(Param.FechaDesde))
+                Q_D.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
 
             End If
 
@@ -279,27 +279,27 @@ Partial Public Class TFactura
             ' to both.
             Q_D_F.From(_tbjoin)
 
-            Q_D_F.Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q_D_F.Where(New TField("S", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
+            Q_D_F.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q_D_F.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
-            Q_D_F.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("S", "Emp_Id"))
-            Q_D_F.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._In, New TConjunto(CStr(TTipoDoc._FACTURA) + "," + CStr(TTipoDoc._DEVOLUCION)))
+            Q_D_F.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            Q_D_F.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(CStr(TTipoDoc._FACTURA) + "," + CStr(TTipoDoc._DEVOLUCION)))
 
-            Q_D_F.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
+            Q_D_F.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' Keep this filter in step with the invoice branch so both halves of the union answer
             ' the same lookup.
             If Param.TipoFiltro = TParam._ID Then
-                Q_D_F.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+                Q_D_F.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Else
-                Q_D_F.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas._SIMPLE, ""), OperadoresFiltros._Igual, New TValue(Param.FechaDesde))
+                Q_D_F.Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd, ""), OperadoresFiltros.Igual, New TValue(Param.FechaDesde))
 
             End If
 
 
             ''Ordenando por Sucursal por Nombre
-            Q_D_F.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden._Asc)
-            Q_D_F.OrdenBy(New TField("A", "Factura_Id"), TipoOrden._Desc)
+            Q_D_F.OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
+            Q_D_F.OrdenBy(New TField("A", "Factura_Id"), TipoOrden.Descendente)
 
 
             ''Unir

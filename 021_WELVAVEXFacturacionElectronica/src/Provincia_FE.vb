@@ -63,7 +63,7 @@ Public Class TParametro_FE
             loSql.Selected(New TField("A", "Id"))
             loSql.Selected(New TField("A", "Valor"))
             loSql.From(New TFrom("Parametro", "A", True))
-            loSql.Where(New TField("A", "IdEmisor"), OperadoresFiltros.opIgual, New TValue(pEmisor))
+            loSql.Where(New TField("A", "IdEmisor"), OperadoresFiltros.Igual, New TValue(pEmisor))
             loSql.OrdenBy(New TField("A", "Id"))
             If loSql.Open() Then
                 ' Returns True even when the issuer has no rows, and then Col is reset to a
@@ -91,7 +91,7 @@ Public Class TParametro_FE
             ' issuer not written below is lost on every save.
             Dim lDelete As New TDelete(_Conexion)
             lDelete.Table = "Parametro"
-            lDelete.Where(New TField("IdEmisor"), OperadoresFiltros.opIgual, New TValue(pEmisor))
+            lDelete.Where(New TField("IdEmisor"), OperadoresFiltros.Igual, New TValue(pEmisor))
             If Not lDelete.Execute Then
                 Throw New Exception(lDelete.MSG_Error)
             End If
@@ -255,7 +255,7 @@ Public Class TProvincia_FE
             With loSql
                 .SetValue("Descripcion", New TValue(_Cols.Descripcion))
                 .SetValue("Fec_Actualizacion", New TField("GETDATE()"))
-                .Where(New TField("IdProvincia"), OperadoresFiltros.opIgual, New TValue(_Cols.IdProvincia))
+                .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
             End With
             If loSql.Execute() Then
                 Return True
@@ -275,7 +275,7 @@ Public Class TProvincia_FE
             Dim loSql As New TDelete(_Conexion)
             loSql.Table = "Provincia"
             With loSql
-                .Where(New TField("IdProvincia"), OperadoresFiltros.opIgual, New TValue(_Cols.IdProvincia))
+                .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
             End With
             If loSql.Execute() Then
                 Return True
@@ -296,7 +296,7 @@ Public Class TProvincia_FE
             loSql.Selected(New TField("A", "IdProvincia", "IdProvincia"))
             loSql.Selected(New TField("A", "Descripcion", "Descripcion"))
             loSql.From(New TFrom("Provincia", "A", True))
-            loSql.Where(New TField("IdProvincia"), OperadoresFiltros.opIgual, New TValue(_Cols.IdProvincia))
+            loSql.Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
             If loSql.Open() Then
                 If loSql.RowCount > 0 Then
                     ' _Data is cleared first because Record_Load reads only Tables(0), so the
@@ -333,9 +333,9 @@ Public Class TProvincia_FE
             loSql.Selected(New TField("A", "IdProvincia", "Id"))
             loSql.Selected(New TField("A", "Descripcion", "Descripcion"))
             If Param.TipoFiltro = TParam.Nombre Then
-                loSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+                loSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             loSql.From(New TFrom("Provincia", "A", True))
             ' Orders by the column as stored; if it holds text, "10" sorts before "2", unlike
@@ -368,9 +368,9 @@ Public Class TProvincia_FE
 
             ' Any other TipoFiltro adds no filter and returns every province.
             If Param.TipoFiltro = TParam.Nombre Then
-                loSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.opContiene, New TConjunto(Param.Nombre))
+                loSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.opIgual, New TValue(Param.Id))
+                loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
             loSql.From(New TFrom("Provincia", "A", True))
@@ -435,7 +435,7 @@ Public Class TProvincia_FE
             loSql.Selected(New TField("A", "IdProvincia", "Id"))
             loSql.From(New TFrom("Provincia", "A", True))
 
-            loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.opIgual, New TValue(_Cols.IdProvincia))
+            loSql.Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
 
             If loSql.Open() Then
                 Return loSql.RowCount > 0

@@ -179,7 +179,7 @@ Public Class TBarrio_FE
                 .Where(New TField("IdCanton"), OperadoresFiltros.Igual, New TValue(Param.IdCanton))
                 .Where(New TField("IdDistrito"), OperadoresFiltros.Igual, New TValue(Param.IdDistrito))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Descripcion"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "IdBarrio"), OperadoresFiltros.Igual, New TValue(Param.IdBarrio))
                 End If
@@ -220,7 +220,7 @@ Public Class TBarrio_FE
                 .Selected(New TField("A", "IdBarrio", "Id"))
                 .Selected(New TField("A", "Descripcion", "Descripcion"))
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Descripcion"), OperadoresFiltros.Contenga, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     .Where(New TField("A", "IdBarrio"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If

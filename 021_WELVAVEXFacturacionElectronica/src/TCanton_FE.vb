@@ -77,8 +77,8 @@ Public Class TCanton_FE
         .SetValue("Fec_Actualizacion", New TField("GETDATE()"))
         ' Both keys are needed because codes are numbered per province, so the same IdCanton can
         ' appear under several provinces.
-        .Where(New TField("IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
-        .Where(New TField("IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
+        .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
+        .Where(New TField("IdCanton"), OperadoresFiltros.Igual, New TValue(_Cols.IdCanton))
 
         If .Execute Then
           Return True
@@ -100,8 +100,8 @@ Public Class TCanton_FE
       Dim Del As New TDelete(_Conexion)
       With Del
         .Table = "Canton"
-        .Where(New TField("IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
-        .Where(New TField("IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
+        .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
+        .Where(New TField("IdCanton"), OperadoresFiltros.Igual, New TValue(_Cols.IdCanton))
 
         If .Execute Then
           Return True
@@ -125,8 +125,8 @@ Public Class TCanton_FE
         .Selected(New TField("A", "IdCanton", "IdCanton"))
         .Selected(New TField("A", "Descripcion", "Descripcion"))
         .From(New TFrom("Canton", "A", True))
-        .Where(New TField("IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
-        .Where(New TField("IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
+        .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
+        .Where(New TField("IdCanton"), OperadoresFiltros.Igual, New TValue(_Cols.IdCanton))
 
         If .Open Then
           If .RowCount > 0 Then
@@ -164,13 +164,13 @@ Public Class TCanton_FE
 
         .From(New TFrom("Canton", "A", True))
 
-        .Where(New TField("IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(Param.IdProvincia))
+        .Where(New TField("IdProvincia"), OperadoresFiltros.Igual, New TValue(Param.IdProvincia))
         ' With any other filter type, only the province filter applies and every district of that
         ' province is listed.
         If Param.TipoFiltro = TParam.Nombre Then
-          .Where(New TField("A", "Descripcion"), OperadoresFiltros.Comp_Like, New TConjunto(Param.Nombre))
+          .Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
         ElseIf Param.TipoFiltro = TParam.Codigo Then
-          .Where(New TField("A", "IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(Param.IdCanton))
+          .Where(New TField("A", "IdCanton"), OperadoresFiltros.Igual, New TValue(Param.IdCanton))
         End If
 
         .OrdenBy(New TField("A", "IdCanton"), TipoOrden.Ascendente)
@@ -203,13 +203,13 @@ Public Class TCanton_FE
         .Selected(New TField("A", "Descripcion", "Descripcion"))
 
         If Param.TipoFiltro = TParam.Nombre Then
-          .Where(New TField("A", "Descripcion"), OperadoresFiltros.Comp_Like, New TConjunto(Param.Nombre))
+          .Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
         ElseIf Param.TipoFiltro = TParam.Codigo Then
-          .Where(New TField("A", "IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(Param.Id))
+          .Where(New TField("A", "IdCanton"), OperadoresFiltros.Igual, New TValue(Param.Id))
         End If
         ' Lista takes the province from Nivel1 and the code from Id, while List reads IdProvincia
         ' and IdCanton.
-        .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Comp_Equals, New TConjunto(Param.Nivel1))
+        .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TConjunto(Param.Nivel1))
         .From(New TFrom("Canton", "A", True))
 
         ' Sorting on the converted code puts 2 before 10, which a text sort would not.
@@ -252,7 +252,7 @@ Public Class TCanton_FE
       ' 10 a text maximum gives "9" but this gives 10, so the next code is 11. A province with no
       ' districts yields NULL and gets 1, and so does a failed query.
       .Selected(New TMax(New TField("CONVERT(SMALLINT, A.IdCanton)"), "Maximo"))
-      .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
+      .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
       .From(New TFrom("Canton", "A", True))
 
       If .Open Then
@@ -275,8 +275,8 @@ Public Class TCanton_FE
         .From(New TFrom("Canton", "A", True))
         .Selected(New TField("A", "IdCanton", "Id"))
 
-        .Where(New TField("A", "IdCanton"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdCanton))
-        .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Comp_Equals, New TValue(_Cols.IdProvincia))
+        .Where(New TField("A", "IdCanton"), OperadoresFiltros.Igual, New TValue(_Cols.IdCanton))
+        .Where(New TField("A", "IdProvincia"), OperadoresFiltros.Igual, New TValue(_Cols.IdProvincia))
 
         If .Open() Then
           Return (Qry.RowCount > 0)

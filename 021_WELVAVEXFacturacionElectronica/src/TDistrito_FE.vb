@@ -181,7 +181,7 @@ Public Class TDistrito_FE
 
             ' Any other TipoFiltro lists every district of the province and canton.
             If Param.TipoFiltro = TParam.Nombre Then
-                oSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.contener, New TConjunto(Param.Nombre))
+                oSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 oSql.Where(New TField("A", "IdDistrito"), OperadoresFiltros.igual, New TValue(Param.IdDistrito))
             End If
@@ -219,7 +219,7 @@ Public Class TDistrito_FE
             oSql.Selected(New TField("A", "Descripcion", "Descripcion"))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                oSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.contener, New TConjunto(Param.Nombre))
+                oSql.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
                 oSql.Where(New TField("A", "IdDistrito"), OperadoresFiltros.igual, New TValue(Param.Id))
             End If

@@ -350,7 +350,7 @@ Public Class TEmisor_FE
 			' The name filter applies only when TipoFiltro is Nombre. Any other filter type
 			' returns every issuer.
 			If pParam.TipoFiltro = TParam.Nombre Then
-				Query.Where(New TField("A", "Nombre"), OperadoresFiltros.IgualIgnorandoCasos, New TConjunto(pParam.Nombre))
+				Query.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(pParam.Nombre))
 			End If
 
 			' Results come back sorted by Nombre in ascending order, whether filtered or not.

@@ -691,7 +691,7 @@ Public Class TFacturaElectronica
     Private Function Crea_Query_Servicios(pEmp_id As Integer, pTipoDoc_Id As Integer, pSuc_id As Integer, pCaja_id As Integer, pFactura_Id As Integer, pTabla As String) As DataTable
         Dim _Query As New TQuery(_Transaccion.Conexion)
 
-        _Query.Selected(New TCast(New TField("A", "Servicio_Id"), TypeField.Entero, "Servicio_id"))
+        _Query.Selected(New TCast(New TField("A", "Servicio_Id"), TypeField.Int, "Servicio_id"))
         _Query.Selected(New TField("B", "Servicio_Nombre"))
         _Query.Selected(New TField("A", "Detalle_Monto", "Monto"))
         _Query.Selected(New TField("A", "Detalle_Total", "Total"))

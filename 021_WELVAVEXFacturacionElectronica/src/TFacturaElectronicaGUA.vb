@@ -100,9 +100,9 @@ Public Class TFacturaElectronicaGUA
         Prs_Temp.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.igual, New AccesoDatos.TValue(_Emp_Id))
         ' Rows that reach 20 attempts are no longer selected and stay in FE_Cola_Contingencia
         ' without retries.
-        Prs_Temp.Where(New AccesoDatos.TField("Cola_Intento"), AccesoDatos.OperadoresFiltros._Menor, New AccesoDatos.TValue(20))
+        Prs_Temp.Where(New AccesoDatos.TField("Cola_Intento"), AccesoDatos.OperadoresFiltros.Menor, New AccesoDatos.TValue(20))
 
-        Prs_Temp.OrdenBy(New AccesoDatos.TField("Cola_id"), WELVAVEX.AccesoDatos.TipoOrden.ASC)
+        Prs_Temp.OrdenBy(New AccesoDatos.TField("Cola_id"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 
 
         ' Certification runs before BeginTransaction, so a rollback of the writes cannot undo a
@@ -1364,7 +1364,7 @@ Public Class TFacturaElectronicaGUA
 
         Dim Sel_Prd_TQ_Temp As New WELVAVEX.AccesoDatos.TQuery(Me._Transaccion.Conexion)
 
-        Sel_Prd_TQ_Temp.Selected(New AccesoDatos.TCast(New AccesoDatos.TField("A", "Servicio_Id"), WELVAVEX.AccesoDatos.TypeField.Entero, "Servicio_id"))
+        Sel_Prd_TQ_Temp.Selected(New AccesoDatos.TCast(New AccesoDatos.TField("A", "Servicio_Id"), WELVAVEX.AccesoDatos.TypeField.Int, "Servicio_id"))
         Sel_Prd_TQ_Temp.Selected(New AccesoDatos.TField("B", "Servicio_Nombre"))
         Sel_Prd_TQ_Temp.Selected(New AccesoDatos.TField("A", "Detalle_Monto", "Monto"))
         Sel_Prd_TQ_Temp.Selected(New AccesoDatos.TField("A", "Detalle_Total", "Total"))

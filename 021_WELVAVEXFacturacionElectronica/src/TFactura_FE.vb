@@ -53,32 +53,32 @@ Public Class TFactura_FE
             ' reply, or one without both tags in order, gives ''.
             read.Selected(New TField("case when CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) > 0 AND CHARINDEX('</DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) >= (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16) then (SUBSTRING(A.XmlMensajeHacienda, (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16), (CHARINDEX('</DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS)) - (CHARINDEX('<DetalleMensaje>', A.XmlMensajeHacienda COLLATE Latin1_General_CI_AS) + 16) )) ELSE '' END MotivoContingencia"))
 
-            read.Where(New TField("A", "IdEmisor"), OperadoresFiltros.kEigual, New TValue(pEmisor))
+            read.Where(New TField("A", "IdEmisor"), OperadoresFiltros.Igual, New TValue(pEmisor))
 
             If pTipoDocumento <> "" Then
-                read.Where(New TField("A", "TipoDocumento"), OperadoresFiltros.kEigual, New TValue(pTipoDocumento))
+                read.Where(New TField("A", "TipoDocumento"), OperadoresFiltros.Igual, New TValue(pTipoDocumento))
             End If
 
             ' Both bounds compare the date part as text, so the range includes the first and last
             ' day whatever the time.
-            read.Where(New TDateTOString(New TField("A", "FechaRegistro"), FormatoFechas.aaaammdd_UsingGuiones, "FechaRegistro"), OperadoresFiltros.kEmayorIgual, New TValue(pFechaInicio.ToString("yyyyMMdd")))
-            read.Where(New TDateTOString(New TField("A", "FechaRegistro"), FormatoFechas.aaaammdd_UsingGuiones, "FechaRegistro"), OperadoresFiltros.kEmenorIgual, New TValue(pFechaFinal.ToString("yyyyMMdd")))
+            read.Where(New TDateTOString(New TField("A", "FechaRegistro"), FormatoFechas.YYYYMMdd, "FechaRegistro"), OperadoresFiltros.MayorOIgual, New TValue(pFechaInicio.ToString("yyyyMMdd")))
+            read.Where(New TDateTOString(New TField("A", "FechaRegistro"), FormatoFechas.YYYYMMdd, "FechaRegistro"), OperadoresFiltros.MenorOIgual, New TValue(pFechaFinal.ToString("yyyyMMdd")))
             ' In SQL Server, SUBSTRING from position 0 with length 4 returns only the first three
             ' characters. For "001..." this gives 1, which matches pSucursal = 1. This branch
             ' filter is always applied, so there is no "all branches" value.
-            read.Where(New TField("CONVERT(SMALLINT, SUBSTRING(NumConsecutivo, 0, 4))"), OperadoresFiltros.kEigual, New TValue(pSucursal))
+            read.Where(New TField("CONVERT(SMALLINT, SUBSTRING(NumConsecutivo, 0, 4))"), OperadoresFiltros.Igual, New TValue(pSucursal))
             ' Values 1 to 3 filter on Estado only. Value 4 means Estado 4 and ACEPTADO, and value
             ' 5 means Estado 4 and RECHAZADO. Any other value applies no status filter.
             Select Case pEstado
                 Case 1, 2, 3
-                    read.Where(New TField("A", "Estado"), OperadoresFiltros.kEigual, New TValue(pEstado))
+                    read.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(pEstado))
                 Case 4 ' aceptado
-                    read.Where(New TField("A", "Estado"), OperadoresFiltros.kEigual, New TValue(pEstado))
-                    read.Where(New TField("A", "EstadoHacienda"), OperadoresFiltros.kEigual, New TValue("ACEPTADO"))
+                    read.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(pEstado))
+                    read.Where(New TField("A", "EstadoHacienda"), OperadoresFiltros.Igual, New TValue("ACEPTADO"))
 
                 Case 5 ' rechazado
-                    read.Where(New TField("A", "Estado"), OperadoresFiltros.kEigual, New TValue(4))
-                    read.Where(New TField("A", "EstadoHacienda"), OperadoresFiltros.kEigual, New TValue("RECHAZADO"))
+                    read.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(4))
+                    read.Where(New TField("A", "EstadoHacienda"), OperadoresFiltros.Igual, New TValue("RECHAZADO"))
             End Select
 
             read.From(New TFrom("Factura", "A", True))
@@ -129,7 +129,7 @@ Public Class TFactura_FE
                 .SetValue("XMLMensajeHacienda", New TValue(""))
                 .SetValue("IndError", New TValue(0))
                 .SetValue("EstadoHacienda", New TValue(""))
-                .Where(New TField("idFactura"), OperadoresFiltros.kEigual, New TValue(_Cols.IdFactura))
+                .Where(New TField("idFactura"), OperadoresFiltros.Igual, New TValue(_Cols.IdFactura))
                 If Not .Execute() Then
                     Throw New Exception(.MSG_Error)
                 End If

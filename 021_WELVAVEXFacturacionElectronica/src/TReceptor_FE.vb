@@ -445,7 +445,7 @@ Public Class TReceptor_FE
 
             ' Any other TipoFiltro adds no condition, so the whole table is returned.
             If pParam.TipoFiltro = TParam.Nombre Then
-                _Select.Where(New TField("A", "Nombre"), OperadoresFiltros.Similar, New TConjunto(pParam.Nombre))
+                _Select.Where(New TField("A", "Nombre"), OperadoresFiltros.Parecido, New TConjunto(pParam.Nombre))
             End If
 
             _Select.OrdenBy(New TField("A", "Id"), TipoOrden.Ascendente)

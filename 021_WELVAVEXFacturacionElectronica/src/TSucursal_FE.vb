@@ -222,7 +222,7 @@ Public Class TSucursal_FE
             SQL_Str.Selected(New TField("A", "Descripcion"))
             SQL_Str.Selected(New TField("A", "NoSucursalHacienda"))
             SQL_Str.From(New TFrom("Sucursal", "A", True))
-            SQL_Str.Where(New TField("A", "Descripcion"), OperadoresFiltros.Semejante, New TConjunto(Param.Nombre))
+            SQL_Str.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             SQL_Str.OrdenBy(New TField("A", "IdSucursal"), TipoOrden.Ascendente)
             If SQL_Str.Open Then
                 ' Rows are taken as Object, so each column is read late-bound and converted on

@@ -132,7 +132,7 @@ Public Class Tipo_Identificacion_FE
             zQry.Selected(New TField("A", "Tipo_Formato_Extranjero"))
             zQry.From(New TFrom("Tipo_Identificacion", "A", True))
             If Param.TipoFiltro = TParam.String Then
-                zQry.Where(New TField("A", "Descripcion"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                zQry.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Numerico Then
                 zQry.Where(New TField("A", "Tipo_Formato_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -219,7 +219,7 @@ Public Class Tipo_Identificacion_FE
             zQry.Selected(New TField("A", "Tipo_Formato_Extranjero"))
             zQry.From(New TFrom("Tipo_Identificacion", "A", True))
             If Param.TipoFiltro = TParam.String Then
-                zQry.Where(New TField("A", "Descripcion"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                zQry.Where(New TField("A", "Descripcion"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Numerico Then
                 zQry.Where(New TField("A", "Tipo_Formato_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

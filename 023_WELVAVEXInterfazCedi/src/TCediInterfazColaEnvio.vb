@@ -235,7 +235,7 @@ Public Class TCediInterfazColaEnvio
                 .Selected(New TField("Cola_Msg_Error"))
                 .From(New TFrom("CEDI_Interfaz_Cola_Envio", True))
                 ' Rows that have reached _CantidadIntentos attempts are left out.
-                .Where(New TField("Cola_Intentos_Envio"), OperadoresFiltros.MenorQue, New TValue(_CantidadIntentos))
+                .Where(New TField("Cola_Intentos_Envio"), OperadoresFiltros.Menor, New TValue(_CantidadIntentos))
             End With
 
             If pSelect.Open Then
@@ -341,10 +341,10 @@ Public Class TCediInterfazColaEnvio
                 .Selected(New TField("P", "Parametro_Valor", "Interfaz_Cedi_Tipo"))
                 .From(New TFrom("CEDI_Interfaz_Cola_Envio", "C", True))
                 .From(pFrom)
-                .Where(New TField("C", "Cola_Intentos_Envio"), OperadoresFiltros.MenorQue, New TValue(_CantidadIntentos))
+                .Where(New TField("C", "Cola_Intentos_Envio"), OperadoresFiltros.Menor, New TValue(_CantidadIntentos))
                 ' The filter keeps only the Interfaz_Cedi_Tipo parameter row, giving one joined
                 ' row per queued entry when the branch defines it once.
-                .Where(New TField("P", "Parametro_Nombre"), OperadoresFiltros.In, New TConjuntoString("Interfaz_Cedi_Tipo"))
+                .Where(New TField("P", "Parametro_Nombre"), OperadoresFiltros.En, New TConjuntoString("Interfaz_Cedi_Tipo"))
             End With
             ' Returns True even when no rows match, leaving an empty table in _Data. Unlike List,
             ' _Eof is set to False in that case.

@@ -204,24 +204,24 @@ Public Class TCediInterfazMasiva
             ' alias is narrowed by its Parametro_Nombre in the WHERE. Because those tests sit
             ' in WHERE, a branch missing any of the three parameters gives no row, even though
             ' the joins are left joins.
-            Dim vPSucursal_Interfaz As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "B", True)
+            Dim vPSucursal_Interfaz As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "B", True)
             With vPSucursal_Interfaz
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("B", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             End With
 
-            Dim vPTercero As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "C", True)
+            Dim vPTercero As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "C", True)
             With vPTercero
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("C", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
             End With
 
-            Dim vPSucursal_Bodega As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "D", True)
+            Dim vPSucursal_Bodega As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "D", True)
             With vPSucursal_Bodega
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("D", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("D", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
             End With
 
             Dim vQuery As New TQuery(_Transaccion.Conexion)
@@ -236,16 +236,16 @@ Public Class TCediInterfazMasiva
                 .From(vPSucursal_Interfaz)
                 .From(vPTercero)
                 .From(vPSucursal_Bodega)
-                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.filIgual, New TValue("1"))
-                .Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Cedi_Tipo"))
-                .Where(New TField("B", "Parametro_Valor"), OperadoresFiltros.filIgual, New TValue(_TipoInterfaz))
+                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue("1"))
+                .Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Cedi_Tipo"))
+                .Where(New TField("B", "Parametro_Valor"), OperadoresFiltros.Igual, New TValue(_TipoInterfaz))
 
 
-                .Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Tercero"))
-                .Where(New TField("C", "Parametro_Valor"), OperadoresFiltros.filIgual, New TValue("SI"))
+                .Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Tercero"))
+                .Where(New TField("C", "Parametro_Valor"), OperadoresFiltros.Igual, New TValue("SI"))
 
 
-                .Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Bodega_RecepcionMercaderia"))
+                .Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
 
 
             End With
@@ -288,50 +288,50 @@ Public Class TCediInterfazMasiva
 
         Try
 
-            Dim vPSucursal_Interfaz As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "B", True)
+            Dim vPSucursal_Interfaz As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "B", True)
             With vPSucursal_Interfaz
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("B", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             End With
 
-            Dim vPTercero As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "C", True)
+            Dim vPTercero As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "C", True)
             With vPTercero
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("C", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
             End With
 
-            Dim vPSucursal_Bodega As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "D", True)
+            Dim vPSucursal_Bodega As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "D", True)
             With vPSucursal_Bodega
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("D", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("D", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
             End With
 
-            Dim vPUrl As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "E", True)
+            Dim vPUrl As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "E", True)
             With vPUrl
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("E", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("E", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
 
             End With
 
-            Dim vPDatabase As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "F", True)
+            Dim vPDatabase As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "F", True)
             With vPDatabase
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("F", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("F", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
             End With
 
 
-            Dim vPUsuario As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "G", True)
+            Dim vPUsuario As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "G", True)
             With vPUsuario
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("G", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("G", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("G", "Suc_Id"))
             End With
 
-            Dim vPPass As New TJoin(TTipoJoin.JoinLeft, "Parametro_Sucursal", "H", True)
+            Dim vPPass As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "H", True)
             With vPPass
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("H", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("H", "Suc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("H", "Suc_Id"))
             End With
 
             Dim vQuery As New TQuery(_Transaccion.Conexion)
@@ -360,14 +360,14 @@ Public Class TCediInterfazMasiva
                 .From(vPPass)
                 ' Each of the seven Parametro_Nombre tests is in WHERE, so a branch that lacks
                 ' any one of these parameter rows is left out of the result entirely.
-                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.filIgual, New TValue("1"))
-                .Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Cedi_Tipo"))
-                .Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Tercero"))
-                .Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Bodega_RecepcionMercaderia"))
-                .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Url"))
-                .Where(New TField("F", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Tercero_Base_Datos"))
-                .Where(New TField("G", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Tercero_Usuario"))
-                .Where(New TField("H", "Parametro_Nombre"), OperadoresFiltros.filIgual, New TValue("Interfaz_Tercero_Contrasena"))
+                .Where(New TField("A", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue("1"))
+                .Where(New TField("B", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Cedi_Tipo"))
+                .Where(New TField("C", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Tercero"))
+                .Where(New TField("D", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
+                .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Url"))
+                .Where(New TField("F", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Tercero_Base_Datos"))
+                .Where(New TField("G", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Tercero_Usuario"))
+                .Where(New TField("H", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Interfaz_Tercero_Contrasena"))
 
 
             End With
@@ -420,13 +420,13 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Orden_Local_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsOrden.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsOrden.Suc_Id))
-                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.filIgual, New TValue(_ColsOrden.Orden_Id))
-                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.filIgual, New TValue(_ColsOrden.Bodega_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsOrden.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsOrden.Suc_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_ColsOrden.Orden_Id))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_ColsOrden.Bodega_Id))
                 ' The literal "EN" is used here, not Estado_Interfaz.Enviado, so a change to
                 ' that constant does not reach this filter or the value set below.
-                .Where(New TField("A", "Orden_Estado_Interfaz"), OperadoresFiltros.filIgual, New TValue("EN"))
+                .Where(New TField("A", "Orden_Estado_Interfaz"), OperadoresFiltros.Igual, New TValue("EN"))
 
             End With
 
@@ -495,12 +495,12 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Pedido_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsPedido.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsPedido.Suc_Id))
-                .Where(New TField("A", "CEDI_Id"), OperadoresFiltros.filIgual, New TValue(_ColsPedido.CEDI_Id))
-                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsPedido.Pedido_Id))
-                .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.filIgual, New TValue(_ColsPedido.Bodega_Cedi))
-                .Where(New TField("A", "Pedido_Estado_Interfaz"), OperadoresFiltros.filIgual, New TValue("EN"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsPedido.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsPedido.Suc_Id))
+                .Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_ColsPedido.CEDI_Id))
+                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsPedido.Pedido_Id))
+                .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.Igual, New TValue(_ColsPedido.Bodega_Cedi))
+                .Where(New TField("A", "Pedido_Estado_Interfaz"), OperadoresFiltros.Igual, New TValue("EN"))
 
 
             End With
@@ -578,9 +578,9 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Pedido_Detalle", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(pEmp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(pSuc_Id))
-                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.filIgual, New TValue(pPedido_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(pPedido_Id))
 
             End With
 
@@ -643,9 +643,9 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Orden_Local_Detalle", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(pEmp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(pSuc_Id))
-                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.filIgual, New TValue(pOrden_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(pOrden_Id))
 
             End With
 
@@ -705,8 +705,8 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Tipo_Mov_Inventario", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsTipoMovimiento.Emp_Id))
-                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.filIgual, New TValue(_ColsTipoMovimiento.Tipo_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsTipoMovimiento.Emp_Id))
+                .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(_ColsTipoMovimiento.Tipo_Id))
 
             End With
 
@@ -782,9 +782,9 @@ Public Class TCediInterfazMasiva
             Dim vQuery As New TQuery(_Transaccion.Conexion)
             vQuery.Selected(New TField("A", "Unidad_Id"))
             vQuery.From(New TFrom("Unidad", "A", True))
-            vQuery.Where(New TField("Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
-            vQuery.Where(New TField("Unidad_Tipo"), OperadoresFiltros.filIgual, New TValue(pUnidadTipo))
-            vQuery.Where(New TField("Unidad_Default"), OperadoresFiltros.filIgual, New TValue(1))
+            vQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
+            vQuery.Where(New TField("Unidad_Tipo"), OperadoresFiltros.Igual, New TValue(pUnidadTipo))
+            vQuery.Where(New TField("Unidad_Default"), OperadoresFiltros.Igual, New TValue(1))
 
             If vQuery.Open Then
                 If vQuery.RowCount > 0 Then
@@ -822,28 +822,28 @@ Public Class TCediInterfazMasiva
         Try
             Dim vUpdate As New TUpdate(_Transaccion.Conexion)
 
-            Dim vJoin_Articulo As New TJoin(TTipoJoin.JoinLeft, "Articulo", "A", True)
+            Dim vJoin_Articulo As New TJoin(TTipoJoin.Left, "Articulo", "A", True)
             With vJoin_Articulo
                 ' The joins refer to Inv_Despacho_Detalle by its table name, because the FROM
                 ' below adds it without an alias.
-                .Where(New TField("Inv_Despacho_Detalle", "Emp_Id"), OperadoresFiltros.filIgual, New TField("A", "Emp_Id"))
-                .Where(New TField("Inv_Despacho_Detalle", "Articulo_Id"), OperadoresFiltros.filIgual, New TField("A", "Articulo_Id"))
+                .Where(New TField("Inv_Despacho_Detalle", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("Inv_Despacho_Detalle", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
-            Dim vJoin_Unidad_Conversion As New TJoin(TTipoJoin.JoinDefault, "Unidad_Conversion", "U", True)
+            Dim vJoin_Unidad_Conversion As New TJoin(TTipoJoin.Inner, "Unidad_Conversion", "U", True)
             With vJoin_Unidad_Conversion
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("U", "Emp_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("U", "Emp_Id"))
                 If PTipo = TTipo_Unidad_Medida.Volumen Then
 
-                    .Where(New TField("A", "Unidad_Id_Volumen"), OperadoresFiltros.filIgual, New TField("U", "Unidad_Conversion_Id"))
+                    .Where(New TField("A", "Unidad_Id_Volumen"), OperadoresFiltros.Igual, New TField("U", "Unidad_Conversion_Id"))
                     vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Unidad_Volumen", New TValue(pUnidad_Default))
-                    vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Volumen", New TIsNull(New TExpOperation(New TField("U", "Unidad_Conversion_Factor"), OperacionExp.ExpMultiplicacion, New TField("A", "Articulo_Cubicaje_Empaque")), New TValue(0)))
+                    vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Volumen", New TIsNull(New TExpOperation(New TField("U", "Unidad_Conversion_Factor"), OperacionExp.Mult, New TField("A", "Articulo_Cubicaje_Empaque")), New TValue(0)))
 
                 ElseIf PTipo = TTipo_Unidad_Medida.Peso Then
 
-                    .Where(New TField("A", "Unidad_Id_Peso"), OperadoresFiltros.filIgual, New TField("U", "Unidad_Conversion_Id"))
+                    .Where(New TField("A", "Unidad_Id_Peso"), OperadoresFiltros.Igual, New TField("U", "Unidad_Conversion_Id"))
                     vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Unidad_Peso", New TValue(pUnidad_Default))
-                    vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Peso", New TIsNull(New TExpOperation(New TField("U", "Unidad_Conversion_Factor"), OperacionExp.ExpMultiplicacion, New TField("A", "Articulo_Peso_Empaque")), New TValue(0)))
+                    vUpdate.SetValue("Inv_Despacho_Detalle.Detalle_Peso", New TIsNull(New TExpOperation(New TField("U", "Unidad_Conversion_Factor"), OperacionExp.Mult, New TField("A", "Articulo_Peso_Empaque")), New TValue(0)))
 
                 End If
             End With
@@ -855,17 +855,17 @@ Public Class TCediInterfazMasiva
                 .From(vJoin_Articulo)
                 .From(vJoin_Unidad_Conversion)
 
-                .Where(New TField("Inv_Despacho_Detalle", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
-                .Where(New TField("Inv_Despacho_Detalle", "CEDI_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.CEDI_Id))
-                .Where(New TField("Inv_Despacho_Detalle", "Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
-                .Where(New TField("Inv_Despacho_Detalle", "SubPedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.SubPedido_Id))
+                .Where(New TField("Inv_Despacho_Detalle", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Suc_Id))
+                .Where(New TField("Inv_Despacho_Detalle", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.CEDI_Id))
+                .Where(New TField("Inv_Despacho_Detalle", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Pedido_Id))
+                .Where(New TField("Inv_Despacho_Detalle", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.SubPedido_Id))
                 ' No Emp_Id filter is put on Inv_Despacho_Detalle itself. The line's Emp_Id is
                 ' tied to A.Emp_Id by the join, A.Emp_Id to U.Emp_Id, and U.Emp_Id to
                 ' _ColsDespacho.Emp_Id here. So only lines of that company can match.
-                .Where(New TField("U", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
+                .Where(New TField("U", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
                 ' U.Unidad_Id is tested in WHERE, so a line whose article has no conversion
                 ' row to pUnidad_Default is not updated and keeps its previous unit and value.
-                .Where(New TField("U", "Unidad_Id"), OperadoresFiltros.filIgual, New TValue(pUnidad_Default))
+                .Where(New TField("U", "Unidad_Id"), OperadoresFiltros.Igual, New TValue(pUnidad_Default))
 
                 If Not vUpdate.Execute Then Throw New Exception(vUpdate.MSG_Error)
 
@@ -888,14 +888,14 @@ Public Class TCediInterfazMasiva
             Dim vQueryTot As New TQuery(_Transaccion.Conexion)
 
             If PTipo = 4 Then
-                vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.ExpMultiplicacion, New TField("Detalle_Volumen"))), New TValue(0), "Suma"))
+                vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.Mult, New TField("Detalle_Volumen"))), New TValue(0), "Suma"))
 
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Unidad_Volumen", New TValue(pUnidad_Default))
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Volumen", New TField("D", "Suma"))
 
 
             ElseIf PTipo = TTipo_Unidad_Medida.Peso Then
-                vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.ExpMultiplicacion, New TField("Detalle_Peso"))), New TValue(0), "Suma"))
+                vQueryTot.Selected(New TIsNull(New TSum(New TExpOperation(New TField("Detalle_Cantidad_Pedida"), OperacionExp.Mult, New TField("Detalle_Peso"))), New TValue(0), "Suma"))
 
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Unidad_Peso", New TValue(pUnidad_Default))
                 vUpdate.SetValue("Inv_Despacho_Encabezado.Desp_Peso", New TField("D", "Suma"))
@@ -911,11 +911,11 @@ Public Class TCediInterfazMasiva
 
                 .From(New TFrom("Inv_Despacho_Detalle", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
-                .Where(New TField("CEDI_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.CEDI_Id))
-                .Where(New TField("Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
-                .Where(New TField("SubPedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.SubPedido_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Suc_Id))
+                .Where(New TField("CEDI_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.CEDI_Id))
+                .Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Pedido_Id))
+                .Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.SubPedido_Id))
 
                 .GroupBy("", "Emp_Id")
                 .GroupBy("", "Suc_Id")
@@ -924,13 +924,13 @@ Public Class TCediInterfazMasiva
                 .GroupBy("", "SubPedido_Id")
             End With
 
-            Dim vJoin As New TJoin(TTipoJoin.JoinLeft, vQueryTot, "D")
+            Dim vJoin As New TJoin(TTipoJoin.Left, vQueryTot, "D")
             With vJoin
-                .Where(New TField("Inv_Despacho_Encabezado", "Emp_Id"), OperadoresFiltros.filIgual, New TField("D", "Emp_Id"))
-                .Where(New TField("Inv_Despacho_Encabezado", "CEDI_Id"), OperadoresFiltros.filIgual, New TField("D", "CEDI_Id"))
-                .Where(New TField("Inv_Despacho_Encabezado", "Suc_Id"), OperadoresFiltros.filIgual, New TField("D", "Suc_Id"))
-                .Where(New TField("Inv_Despacho_Encabezado", "Pedido_Id"), OperadoresFiltros.filIgual, New TField("D", "Pedido_Id"))
-                .Where(New TField("Inv_Despacho_Encabezado", "SubPedido_Id"), OperadoresFiltros.filIgual, New TField("D", "SubPedido_Id"))
+                .Where(New TField("Inv_Despacho_Encabezado", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+                .Where(New TField("Inv_Despacho_Encabezado", "CEDI_Id"), OperadoresFiltros.Igual, New TField("D", "CEDI_Id"))
+                .Where(New TField("Inv_Despacho_Encabezado", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
+                .Where(New TField("Inv_Despacho_Encabezado", "Pedido_Id"), OperadoresFiltros.Igual, New TField("D", "Pedido_Id"))
+                .Where(New TField("Inv_Despacho_Encabezado", "SubPedido_Id"), OperadoresFiltros.Igual, New TField("D", "SubPedido_Id"))
             End With
 
             With vUpdate
@@ -1294,12 +1294,12 @@ Public Class TCediInterfazMasiva
             ' SubPedido_Id. Rows are inserted only where B.Emp_Id is null, so an article that
             ' already has a dispatch line for the order is not copied again from
             ' Pedido_Detalle.
-            Dim vJoin As New TJoin(TTipoJoin.JoinLeft, "Inv_Despacho_Detalle", "B", True)
+            Dim vJoin As New TJoin(TTipoJoin.Left, "Inv_Despacho_Detalle", "B", True)
             With vJoin
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TField("B", "Suc_Id"))
-                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.filIgual, New TField("B", "Pedido_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.filIgual, New TField("B", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             End With
 
             With vInsert
@@ -1344,10 +1344,10 @@ Public Class TCediInterfazMasiva
                 .From(New TFrom("Pedido_Detalle", "A", True))
                 .From(vJoin)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
-                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.filIsNull, New TValue(Nothing))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Suc_Id))
+                .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Pedido_Id))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue(Nothing))
 
 
                 If vInsert.Execute Then
@@ -1377,10 +1377,10 @@ Public Class TCediInterfazMasiva
             Dim vDelete As New TDelete(_Transaccion.Conexion)
             With vDelete
                 vDelete.Table = "Inv_Despacho_Detalle"
-                .Where(New TField("Emp_id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
-                .Where(New TField("Suc_id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
-                .Where(New TField("Cedi_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.CEDI_Id))
-                .Where(New TField("Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
+                .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
+                .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Suc_Id))
+                .Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.CEDI_Id))
+                .Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Pedido_Id))
 
                 If Not vDelete.Execute Then
                     _MsgError = vDelete.MSG_Error
@@ -1408,10 +1408,10 @@ Public Class TCediInterfazMasiva
 
         vQuery.Selected(New TMax(New TField("A", "SubPedido_Id"), "Maximo"))
         vQuery.From(New TFrom("Inv_Despacho_Encabezado", "A", True))
-        vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Emp_Id))
-        vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Suc_Id))
-        vQuery.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.CEDI_Id))
-        vQuery.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.filIgual, New TValue(_ColsDespacho.Pedido_Id))
+        vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Emp_Id))
+        vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Suc_Id))
+        vQuery.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.CEDI_Id))
+        vQuery.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_ColsDespacho.Pedido_Id))
 
         If vQuery.Open Then
             If IsDBNull(vQuery.Data.Rows(0)("Maximo")) Then

@@ -202,10 +202,10 @@ Public Class TCediInterfaz_SELTAVEX
                 .From(New TFrom("CEFA_SELTAVEX_CONTROL", True))
                 ' Only control rows with no error recorded and with Tipo "E" and Modo "E" are
                 ' read, at most _Top of them through Oracle's rownum.
-                .Where(New TField("Mensaje_Error"), OperadoresFiltros.IsNull, New TValue("NULL"))
-                .Where(New TField("Tipo"), OperadoresFiltros.IgualQue, New TValue("E"))
-                .Where(New TField("Modo"), OperadoresFiltros.IgualQue, New TValue("E"))
-                .Where(New TField("", "rownum"), OperadoresFiltros.MenorOIgualQue, New TValue(_Top))
+                .Where(New TField("Mensaje_Error"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
+                .Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue("E"))
+                .Where(New TField("Modo"), OperadoresFiltros.Igual, New TValue("E"))
+                .Where(New TField("", "rownum"), OperadoresFiltros.MenorOIgual, New TValue(_Top))
             End With
 
             ' An empty result still returns True, with _Eof set and the empty table added. Callers
@@ -275,16 +275,16 @@ Public Class TCediInterfaz_SELTAVEX
                 ' A -1 in a numeric key means no filter on that column, so a row with every key
                 ' unset lists all pending deliveries.
                 If Not IsDBNull(_DrEntrega("Numero_Entrega")) And _DrEntrega("Numero_Entrega").ToString() <> "-1" Then
-                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.IgualQue, New TValue(_DrEntrega("Numero_Entrega")))
+                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.Igual, New TValue(_DrEntrega("Numero_Entrega")))
                 End If
                 If Not IsDBNull(_DrEntrega("Numero_Solicitud")) And _DrEntrega("Numero_Solicitud").ToString() <> "-1" Then
-                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.IgualQue, New TValue(_DrEntrega("Numero_Solicitud")))
+                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.Igual, New TValue(_DrEntrega("Numero_Solicitud")))
                 End If
                 If Not IsDBNull(_DrEntrega("ID_Farmacia")) And _DrEntrega("ID_Farmacia").ToString() <> "-1" Then
-                    .Where(New TField("ID_Farmacia"), OperadoresFiltros.IgualQue, New TValue(_DrEntrega("ID_Farmacia")))
+                    .Where(New TField("ID_Farmacia"), OperadoresFiltros.Igual, New TValue(_DrEntrega("ID_Farmacia")))
                 End If
                 If Not IsDBNull(_DrEntrega("Tipo_Pedido")) And Not IsNothing(_DrEntrega("Tipo_Pedido")) Then
-                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.IgualQue, New TValue(_DrEntrega("Tipo_Pedido")))
+                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.Igual, New TValue(_DrEntrega("Tipo_Pedido")))
                 End If
             End With
 
@@ -346,23 +346,23 @@ Public Class TCediInterfaz_SELTAVEX
 
                 'Si es devolucion
                 If Not IsDBNull(_DrBorrar("Tipo")) And Not IsNothing(_DrBorrar("Tipo")) Then
-                    .Where(New TField("Tipo"), OperadoresFiltros.IgualQue, New TValue(_DrBorrar("Tipo")))
+                    .Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(_DrBorrar("Tipo")))
                 End If
 
                 If Not IsDBNull(_DrBorrar("Referencia1")) And Not IsNothing(_DrBorrar("Referencia1")) Then
-                    .Where(New TField("Referencia1"), OperadoresFiltros.IgualQue, New TValue(_DrBorrar("Referencia1")))
+                    .Where(New TField("Referencia1"), OperadoresFiltros.Igual, New TValue(_DrBorrar("Referencia1")))
                 End If
 
                 If Not IsDBNull(_DrBorrar("Referencia2")) And Not IsNothing(_DrBorrar("Referencia2")) Then
-                    .Where(New TField("Referencia2"), OperadoresFiltros.IgualQue, New TValue(_DrBorrar("Referencia2")))
+                    .Where(New TField("Referencia2"), OperadoresFiltros.Igual, New TValue(_DrBorrar("Referencia2")))
                 End If
 
                 If Not IsDBNull(_DrBorrar("Referencia3")) And Not IsNothing(_DrBorrar("Referencia3")) Then
-                    .Where(New TField("Referencia3"), OperadoresFiltros.IgualQue, New TValue(_DrBorrar("Referencia3")))
+                    .Where(New TField("Referencia3"), OperadoresFiltros.Igual, New TValue(_DrBorrar("Referencia3")))
                 End If
 
                 If Not IsDBNull(_DrBorrar("Referencia4")) And Not IsNothing(_DrBorrar("Referencia4")) Then
-                    .Where(New TField("Referencia4"), OperadoresFiltros.IgualQue, New TValue(_DrBorrar("Referencia4")))
+                    .Where(New TField("Referencia4"), OperadoresFiltros.Igual, New TValue(_DrBorrar("Referencia4")))
                 End If
 
                 If Not .Execute Then
@@ -409,19 +409,19 @@ Public Class TCediInterfaz_SELTAVEX
                 ' Rows are matched on Tipo and Referencia1 to Referencia3. Referencia4 is not part
                 ' of the match, so control rows that differ only there are updated together.
                 If Not IsDBNull(_DrUpdate("Tipo")) And Not IsNothing(_DrUpdate("Tipo")) Then
-                    .Where(New TField("Tipo"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Tipo")))
+                    .Where(New TField("Tipo"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Tipo")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Referencia1")) And Not IsNothing(_DrUpdate("Referencia1")) Then
-                    .Where(New TField("Referencia1"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Referencia1")))
+                    .Where(New TField("Referencia1"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Referencia1")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Referencia2")) And Not IsNothing(_DrUpdate("Referencia2")) Then
-                    .Where(New TField("Referencia2"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Referencia2")))
+                    .Where(New TField("Referencia2"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Referencia2")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Referencia3")) And Not IsNothing(_DrUpdate("Referencia3")) Then
-                    .Where(New TField("Referencia3"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Referencia3")))
+                    .Where(New TField("Referencia3"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Referencia3")))
                 End If
 
                 If Not .Execute Then
@@ -461,29 +461,29 @@ Public Class TCediInterfaz_SELTAVEX
                 End If
 
                 If Not IsDBNull(_DrUpdate("Proveedor")) And Not IsNothing(_DrUpdate("Proveedor")) Then
-                    .Where(New TField("Proveedor"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Proveedor")))
+                    .Where(New TField("Proveedor"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Proveedor")))
                 End If
 
                 ' A -1 in Numero_Entrega or Numero_Solicitud leaves that key out of the match, as
                 ' a null does for the other keys.
                 If Not IsDBNull(_DrUpdate("Numero_Entrega")) And _DrUpdate("Numero_Entrega").ToString() <> "-1" Then
-                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Numero_Entrega")))
+                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Numero_Entrega")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Tipo_Pedido")) And Not IsNothing(_DrUpdate("Tipo_Pedido")) Then
-                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Tipo_Pedido")))
+                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Tipo_Pedido")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Numero_Solicitud")) And _DrUpdate("Numero_Solicitud").ToString() <> "-1" Then
-                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Numero_Solicitud")))
+                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Numero_Solicitud")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("ID_Producto")) And Not IsNothing(_DrUpdate("ID_Producto")) Then
-                    .Where(New TField("ID_Producto"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("ID_Producto")))
+                    .Where(New TField("ID_Producto"), OperadoresFiltros.Igual, New TValue(_DrUpdate("ID_Producto")))
                 End If
 
                 If Not IsDBNull(_DrUpdate("Tipo_Linea")) And Not IsNothing(_DrUpdate("Tipo_Linea")) Then
-                    .Where(New TField("Tipo_Linea"), OperadoresFiltros.IgualQue, New TValue(_DrUpdate("Tipo_Linea")))
+                    .Where(New TField("Tipo_Linea"), OperadoresFiltros.Igual, New TValue(_DrUpdate("Tipo_Linea")))
                 End If
 
                 If Not .Execute Then
@@ -750,19 +750,19 @@ Public Class TCediInterfaz_SELTAVEX
                 ' Referencia4 to Tipo_Pedido. A null reference drops its condition, so the delete
                 ' is no longer narrowed by that column.
                 If Not IsDBNull(pDrControl("Referencia1")) And Not IsNothing(pDrControl("Referencia1")) Then
-                    .Where(New TField("ID_Farmacia"), OperadoresFiltros.IgualQue, New TValue(pDrControl("Referencia1")))
+                    .Where(New TField("ID_Farmacia"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia1")))
                 End If
 
                 If Not IsDBNull(pDrControl("Referencia2")) And Not IsNothing(pDrControl("Referencia2")) Then
-                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.IgualQue, New TValue(pDrControl("Referencia2")))
+                    .Where(New TField("Numero_Entrega"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia2")))
                 End If
 
                 If Not IsDBNull(pDrControl("Referencia3")) And Not IsNothing(pDrControl("Referencia3")) Then
-                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.IgualQue, New TValue(pDrControl("Referencia3")))
+                    .Where(New TField("Numero_Solicitud"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia3")))
                 End If
 
                 If Not IsDBNull(pDrControl("Referencia4")) And Not IsNothing(pDrControl("Referencia4")) Then
-                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.IgualQue, New TValue(pDrControl("Referencia4")))
+                    .Where(New TField("Tipo_Pedido"), OperadoresFiltros.Igual, New TValue(pDrControl("Referencia4")))
                 End If
 
                 If Not Qry.Execute Then
@@ -848,8 +848,8 @@ Public Class TCediInterfaz_SELTAVEX
                 With Qry
                     .Selected(New TField("ID_DOCUMENTO"))
                     .From(New TFrom("CEFA_SELTAVEX_DOCUMENTO_PO", True))
-                    .Where(New TField("CODIGO_SUCURSAL"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia1")))
-                    .Where(New TField("NUMERO"), OperadoresFiltros.IgualQue, New TValue(_Orden))
+                    .Where(New TField("CODIGO_SUCURSAL"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia1")))
+                    .Where(New TField("NUMERO"), OperadoresFiltros.Igual, New TValue(_Orden))
                 End With
             Else 'Devolucion
                 ' For a devolucion the number joins Referencia2 and Referencia3 with a dash, so
@@ -859,8 +859,8 @@ Public Class TCediInterfaz_SELTAVEX
                 With Qry
                     .Selected(New TField("ID_DOCUMENTO"))
                     .From(New TFrom("CEFA_SELTAVEX_DOCUMENTO", True))
-                    .Where(New TField("CODIGO_SUCURSAL"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia1")))
-                    .Where(New TField("NUMERO"), OperadoresFiltros.IgualQue, New TValue(_Orden))
+                    .Where(New TField("CODIGO_SUCURSAL"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia1")))
+                    .Where(New TField("NUMERO"), OperadoresFiltros.Igual, New TValue(_Orden))
                 End With
             End If
 
@@ -877,20 +877,20 @@ Public Class TCediInterfaz_SELTAVEX
                         .Clear()
                         .Selected(New TField("REFERENCIA1"))
                         .From(New TFrom("CEFA_SELTAVEX_CONTROL", True))
-                        .Where(New TField("TIPO"), OperadoresFiltros.IgualQue, New TValue(_DrData("Tipo")))
-                        .Where(New TField("REFERENCIA1"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia1")))
-                        .Where(New TField("REFERENCIA2"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia2")))
+                        .Where(New TField("TIPO"), OperadoresFiltros.Igual, New TValue(_DrData("Tipo")))
+                        .Where(New TField("REFERENCIA1"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia1")))
+                        .Where(New TField("REFERENCIA2"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia2")))
                         ' Referencia3 and Referencia4 narrow the match only when the row carries a
                         ' non-empty value in them.
                         If Not IsDBNull(_DrData("Referencia3")) AndAlso _DrData("Referencia3").ToString() <> "" Then
-                            .Where(New TField("REFERENCIA3"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia3")))
+                            .Where(New TField("REFERENCIA3"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia3")))
                         End If
 
                         If Not IsDBNull(_DrData("Referencia4")) AndAlso _DrData("Referencia4").ToString() <> "" Then
-                            .Where(New TField("REFERENCIA4"), OperadoresFiltros.IgualQue, New TValue(_DrData("Referencia4")))
+                            .Where(New TField("REFERENCIA4"), OperadoresFiltros.Igual, New TValue(_DrData("Referencia4")))
                         End If
 
-                        .Where(New TField("MODO"), OperadoresFiltros.IgualQue, New TValue(_DrData("Modo")))
+                        .Where(New TField("MODO"), OperadoresFiltros.Igual, New TValue(_DrData("Modo")))
                     End With
 
                     If Qry.Open Then

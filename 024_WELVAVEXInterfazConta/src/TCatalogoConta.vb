@@ -279,7 +279,7 @@ Public Class TCatalogoConta
             lQueyr.Selected(New TField("A", "Estado"))
             lQueyr.Selected(New TField("A", "Fecha_Actualizacion"))
             lQueyr.From(New TFrom("Catalogo", "A", True))
-            lQueyr.Where(New TField("A", "Cuenta"), OperadoresFiltros.Like, New TConjunto(_Cols.Cuenta))
+            lQueyr.Where(New TField("A", "Cuenta"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Cuenta))
             lQueyr.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             If lQueyr.Open Then
                 If lQueyr.RowCount > 0 Then
@@ -329,7 +329,7 @@ Public Class TCatalogoConta
             lQueyr.From(New TFrom("SAP_Catalogo", "A", True))
             lQueyr.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Empresa))
             lQueyr.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena))
-            lQueyr.Where(New TField("A", "Cuenta"), OperadoresFiltros.Like, New TConjunto(_Cols.Cuenta))
+            lQueyr.Where(New TField("A", "Cuenta"), OperadoresFiltros.Parecido, New TConjunto(_Cols.Cuenta))
             lQueyr.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
             If lQueyr.Open Then
                 If lQueyr.RowCount > 0 Then
@@ -575,7 +575,7 @@ Public Class TCatalogoConta
                             ' drops the temp table.
                             lQueyr.Where(New TField("", "CASE WHEN A.Padre IN (Select Cuenta From " & TempTable & " with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ") THEN 1 ELSE 0 END"), OperadoresFiltros.Igual, New TValue(0))
                             lQueyr.Where(New TField("", "CASE WHEN A.Padre IN (Select Cuenta From SAP_Catalogo with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0).Item("Cadena_Id")) & ") THEN 1 ELSE 0 END"), OperadoresFiltros.Igual, New TValue(0))
-                            lQueyr.Where(New TField("A", "Padre"), OperadoresFiltros.Distinto, New TValue("0"))
+                            lQueyr.Where(New TField("A", "Padre"), OperadoresFiltros.Diferente, New TValue("0"))
                             If Not lQueyr.Open Then
                                 Throw New Exception(lQueyr.MSG_Error)
                             Else
@@ -592,7 +592,7 @@ Public Class TCatalogoConta
                                     ' Every row with a parent becomes level 2 here; the insert
                                     ' loop then sets it to its parent's level plus one.
                                     lUpdate.SetValue("Nivel", New TValue(2))
-                                    lUpdate.Where(New TField("Padre"), OperadoresFiltros.Distinto, New TValue("0"))
+                                    lUpdate.Where(New TField("Padre"), OperadoresFiltros.Diferente, New TValue("0"))
                                     If Not lUpdate.Execute Then
                                         Throw New Exception("No fue posible actualizar los datos de los niveles.")
                                     Else
@@ -1023,10 +1023,10 @@ Public Class TCatalogoConta
             lQuery.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
             ' Accounts are kept only when they pass the Exists filter against the Padres values
             ' selected by lQueryH for the same company and chain.
-            lQuery.Where(New TField("A", "ID"), OperadoresFiltros.Exists, Nothing, lQueryH)
+            lQuery.Where(New TField("A", "ID"), OperadoresFiltros.En, Nothing, lQueryH)
             ' The search text is matched against code and name concatenated, so one term can hit
             ' either.
-            lQuery.Where(New TField("A", "Cuenta + Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+            lQuery.Where(New TField("A", "Cuenta + Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             lQuery.OrdenBy(New TField("A", "Nivel"), TipoOrden.Ascendente)
             lQuery.OrdenBy(New TField("A", "Cuenta"), TipoOrden.Ascendente)
             If lQuery.Open Then
@@ -1062,8 +1062,8 @@ Public Class TCatalogoConta
             lQuery.Selected(New TField("", "CAST(SUBSTRING(Padres,LEN(padres) - 5,6) as int)", "Padre"))
             lQuery.From(New TFrom("Catalogo", "A", True))
             lQuery.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
-            lQuery.Where(New TField("A", "ID"), OperadoresFiltros.Exists, Nothing, lQueryH)
-            lQuery.Where(New TField("A", "Cuenta + Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+            lQuery.Where(New TField("A", "ID"), OperadoresFiltros.En, Nothing, lQueryH)
+            lQuery.Where(New TField("A", "Cuenta + Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             lQuery.OrdenBy(New TField("A", "Cuenta"), TipoOrden.Ascendente)
             lQuery.OrdenBy(New TField("A", "Nivel"), TipoOrden.Ascendente)
             If lQuery.Open Then

@@ -213,8 +213,8 @@ Public Class TCentroCostoConta
             Sql.Selected(New TField("", "CAST(SUBSTRING(Padres,LEN(padres) - 5,6) as int)", "Padre"))
             Sql.From(New TFrom("Catalogo_Centro_Costo", "A", True))
             Sql.Where(New TField("A", "Empresa"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
-            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.ASC)
-            Sql.OrdenBy(New TField("A", "Nivel"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.Ascendente)
+            Sql.OrdenBy(New TField("A", "Nivel"), TipoOrden.Ascendente)
             ' ***********************************************************************
             If Sql.Open Then
                 ' Succeeds even with no rows; _Eof reports the empty result, and _Cols is reset
@@ -252,7 +252,7 @@ Public Class TCentroCostoConta
             Sql.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             Sql.Where(New TField("A", "Dimension_ID"), OperadoresFiltros.Igual, New TValue(Param.Id))
             Sql.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
-            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.Ascendente)
             ' ***********************************************************************
             If Sql.Open Then
                 ' Same contract as List_Niveles; here Padre is the stored Padres value, not a
@@ -289,7 +289,7 @@ Public Class TCentroCostoConta
             Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Sql.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             Sql.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
-            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Centro_Costo"), TipoOrden.Ascendente)
             ' ***********************************************************************
             If Sql.Open Then
                 Me._Eof = (Sql.RowCount <= 0)
@@ -549,8 +549,8 @@ Public Class TCentroCostoConta
             ' are expected to share them. An empty input table throws here, and the catch drops
             ' the temporary table. A Padre of "0" marks a root and is excluded by the third
             ' condition.
-            SqlConsVali_Padres.Where(New TField("A", "Padre"), OperadoresFiltros.NotIn, New TField("Select Centro From " & cNombreTempCentros & " with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Cadena_Id")) & ""))
-            SqlConsVali_Padres.Where(New TField("A", "Padre"), OperadoresFiltros.NotIn, New TField("Select Centro_Costo From SAP_Catalogo_Centro_Costo with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Cadena_Id")) & ""))
+            SqlConsVali_Padres.Where(New TField("A", "Padre"), OperadoresFiltros.No_En, New TField("Select Centro From " & cNombreTempCentros & " with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Cadena_Id")) & ""))
+            SqlConsVali_Padres.Where(New TField("A", "Padre"), OperadoresFiltros.No_En, New TField("Select Centro_Costo From SAP_Catalogo_Centro_Costo with(Nolock) Where Emp_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Emp_Id")) & " And Cadena_Id = " & CLng(pDsCuentas.Tables(0).Rows(0)("Cadena_Id")) & ""))
             SqlConsVali_Padres.Where(New TField("A", "Padre"), OperadoresFiltros.Diferente, New TValue("0"))
 
             If Not SqlConsVali_Padres.Open Then
@@ -743,7 +743,7 @@ Public Class TCentroCostoConta
             Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Sql.Where(New TField("A", "Cadena_id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             Sql.Where(New TField("A", "Estado"), OperadoresFiltros.Igual, New TValue(1))
-            Sql.OrdenBy(New TField("A", "Dimension_ID"), TipoOrden.ASC)
+            Sql.OrdenBy(New TField("A", "Dimension_ID"), TipoOrden.Ascendente)
             ' ***********************************************************************
             If Sql.Open Then
                 Me._Eof = (Sql.RowCount <= 0)

@@ -57,7 +57,7 @@ Public Class TAXBXS
             Dim Consulta_x_Parametro As New TQuery(_Transaccion.Conexion)
             Consulta_x_Parametro.Selected(New TField("Parametro_Valor"))
             Consulta_x_Parametro.From(New TFrom("Parametro_Generales", True))
-            Consulta_x_Parametro.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Like, New TField("Nivel"))
+            Consulta_x_Parametro.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Parecido, New TField("Nivel"))
             If Consulta.Open Then
                 If Consulta.RowCount > 0 Then
                     Dim Parametro As New Welvavex.Parametros.TParametrosCadena(_Transaccion.Conexion)
@@ -67,26 +67,26 @@ Public Class TAXBXS
 
                     Dim oQuery As New TQuery(_Transaccion.Conexion)
                     Param.Articulo = Determina_Equivalente(Param.Empresa, Param.Articulo)
-                    Dim Join_SXB As New TJoin(TTipoJoin.Innerjoin, "Bodega", "B", True)
+                    Dim Join_SXB As New TJoin(TTipoJoin.Inner, "Bodega", "B", True)
                     Join_SXB.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                     Join_SXB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-                    Dim Join_AXS As New TJoin(TTipoJoin.Innerjoin, "Articulo", "A", True)
+                    Dim Join_AXS As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
                     Join_AXS.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
 
-                    Dim Join_S As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Sucursal", "AXS", True)
+                    Dim Join_S As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AXS", True)
                     Join_S.Where(New TField("AXS", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                     Join_S.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
                     Join_S.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
 
 
-                    Dim Join_B As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Bodega", "AB", True)
+                    Dim Join_B As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "AB", True)
                     Join_B.Where(New TField("AB", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                     Join_B.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
                     Join_B.Where(New TField("AB", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
                     Join_B.Where(New TField("AB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                    Dim Join_C As New TJoin(TTipoJoin.Leftjoin, "Articulo_x_Compra", "AC", True)
+                    Dim Join_C As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "AC", True)
                     Join_C.Where(New TField("AC", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                     Join_C.Where(New TField("AC", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
                     Join_C.Where(New TField("AC", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
@@ -163,8 +163,8 @@ Public Class TAXBXS
                     End If
                     oQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
 
-                    oQuery.OrdenBy("S", "Suc_Nombre", TipoOrden.Ascending)
-                    oQuery.OrdenBy("B", "Bodega_Nombre", TipoOrden.Ascending)
+                    oQuery.OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+                    oQuery.OrdenBy("B", "Bodega_Nombre", TipoOrden.Ascendente)
 
                     ' Returns True even when no row matches, so callers must check the table's
                     ' row count.
@@ -466,9 +466,9 @@ Public Class TAXBXS
             Dim Consulta As New TStoreProcedure(_Transaccion.Conexion)
             Consulta.SpName = "DemeExistenciaxArticulo"
             Consulta.ResultData = True
-            Consulta.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            Consulta.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-            Consulta.Param(New TValue(Determina_Equivalente(_Cols.Emp_Id, _Cols.Articulo_Id)), TTipoParamSP.Entrada)
+            Consulta.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            Consulta.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            Consulta.Param(New TValue(Determina_Equivalente(_Cols.Emp_Id, _Cols.Articulo_Id)), TTipoParamSP.Input)
 
             If Consulta.Execute Then
                 If Consulta.Data.Rows.Count > 0 Then
@@ -516,8 +516,8 @@ Public Class TAXBXS
             oQuery.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
             oQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
 
-            oQuery.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.MayorIgual, New TValue(pFecha_Inicio))  ' <--- Fecha Inicio  
-            oQuery.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.MenorIgual, New TValue(pFecha_Fin))  ' <--- Fecha Fin  
+            oQuery.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicio))  ' <--- Fecha Inicio  
+            oQuery.Where(New TField("A", "Cola_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Fin))  ' <--- Fecha Fin  
             oQuery.Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.Igual, New TValue("EXT"))
 
             'Relacionar la Empresa
@@ -538,7 +538,7 @@ Public Class TAXBXS
             oQuery.Where(New TField("D", "Unidad_Id"), OperadoresFiltros.Igual, New TField("B", "Unidad_Id"))
 
 
-            oQuery.OrdenBy("A", "Cola_Fecha", TipoOrden.Descending)
+            oQuery.OrdenBy("A", "Cola_Fecha", TipoOrden.Descendente)
 
 
             If oQuery.Open Then
@@ -580,26 +580,26 @@ Public Class TAXBXS
             oCase.AddWhen(New TField("", "AxC.AxC_Rotacion_Dias = 0 And AxC.AxC_Existencia_Total > (AxC.AxC_Rotacion_Maximo) And AxC.AxC_Cantidad_Minima >= (AxC.AxC_Rotacion_Maximo)"), New TField("", "Floor(AxC.AxC_Existencia_Total - AxC.AxC_Cantidad_Minima)"))
 
 
-            Dim Join_Compra As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Compra", "AxC", True)
+            Dim Join_Compra As New TJoin(TTipoJoin.Inner, "Articulo_x_Compra", "AxC", True)
             Join_Compra.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
             Join_Compra.Where(New TField("AxC", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             Join_Compra.Where(New TField("AxC", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
             Join_Compra.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxC", "Articulo_Id"))
 
-            Dim Join_AxB As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Bodega", "AxB", True)
+            Dim Join_AxB As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "AxB", True)
             Join_AxB.Where(New TField("AxC", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
             Join_AxB.Where(New TField("AxC", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
             Join_AxB.Where(New TField("AxC", "Bodega_Id"), OperadoresFiltros.Igual, New TField("AxB", "Bodega_Id"))
             Join_AxB.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxB", "Articulo_Id"))
 
-            Dim Join_AxS As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Sucursal", "AxS", True)
+            Dim Join_AxS As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "AxS", True)
             Join_AxS.Where(New TField("AxC", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxS", "Emp_Id"))
             Join_AxS.Where(New TField("AxC", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxS", "Suc_Id"))
             Join_AxS.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxS", "Articulo_Id"))
 
             ' This inner join keeps only items that also have a row in the distribution centre
             ' warehouse given by pSuc_Cedi and pBodega_Cedi.
-            Dim Join_AxBAux As New TJoin(TTipoJoin.Innerjoin, "Articulo_x_Bodega", "AxBAux", True)
+            Dim Join_AxBAux As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "AxBAux", True)
             Join_AxBAux.Where(New TField("AxC", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxBAux", "Emp_Id"))
             Join_AxBAux.Where(New TField("AxBAux", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Cedi))
             Join_AxBAux.Where(New TField("AxBAux", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Cedi))
@@ -640,7 +640,7 @@ Public Class TAXBXS
             ' Keeps items whose first purchase is at least pCantidadDias days away from today.
             ' Abs makes the distance count in either direction. For example, a first purchase
             ' 45 days ago passes with pCantidadDias = 30.
-            oQueryExceso.Where(New TField(" ", "Abs(Datediff(dd, GetDate(), AxC.AxC_Fec_Primera_Compra))"), OperadoresFiltros.MayorIgual, New TValue(pCantidadDias))
+            oQueryExceso.Where(New TField(" ", "Abs(Datediff(dd, GetDate(), AxC.AxC_Fec_Primera_Compra))"), OperadoresFiltros.MayorOIgual, New TValue(pCantidadDias))
 
             ' The excess query is wrapped as the derived table Tmp so that the Detalle_Exceso
             ' alias can be filtered. A SELECT alias cannot be referenced in the WHERE of the
@@ -662,7 +662,7 @@ Public Class TAXBXS
             oQuery.Selected(New TField("Tmp", "Detalle_Exceso"))
             oQuery.From(New TFrom(oQueryExceso, "Tmp"))
             oQuery.Where(New TField("Tmp", "Detalle_Exceso"), OperadoresFiltros.Diferente, New TValue(0))
-            oQuery.OrdenBy("Tmp", "Articulo_Nombre", TipoOrden.Ascending)
+            oQuery.OrdenBy("Tmp", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If oQuery.Open Then
                 _Eof = False

@@ -426,14 +426,14 @@ Public Class TAjuste : Inherits TManagerTable
                 End If
                 ' Both date bounds are inclusive. If Ajuste_Fecha holds a time later than
                 ' pFechaHasta on the same day, that row is left out.
-                .Where(New TField("A", "Ajuste_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pFechaDesde))
-                .Where(New TField("A", "Ajuste_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pFechaHasta))
+                .Where(New TField("A", "Ajuste_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                .Where(New TField("A", "Ajuste_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
                 .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
                 ' Highest adjustment number first.
-                .OrdenBy("A", "Ajuste_Id", TipoOrden.DESC)
+                .OrdenBy("A", "Ajuste_Id", TipoOrden.Descendente)
 
                 If .Open Then
                     If .RowCount > 0 Then

@@ -367,8 +367,8 @@ Public Class TAjusteCosto
 
             query.Where(New TField("A", "Emp_Id"), , New TValue(_Cols.Emp_Id))
             query.Where(New TField("A", "Suc_Id"), , New TValue(_Cols.Suc_Id))
-            query.Where(New TField("A", "Ajuste_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-            query.Where(New TField("A", "Ajuste_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+            query.Where(New TField("A", "Ajuste_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            query.Where(New TField("A", "Ajuste_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 
             If query.Open Then
                 Me._Eof = (query.RowCount <= 0)
@@ -413,10 +413,10 @@ Public Class TAjusteCosto
                 query_aplicar.SpName = "Inv_Ajuste_Costo_Aplicar"
                 ' Parameters are passed in this order with no names. Keep them in step with the
                 ' procedure's parameter list.
-                query_aplicar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-                query_aplicar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-                query_aplicar.Param(New TValue(_Cols.Ajuste_Id), TTipoParamSP.Entrada)
-                query_aplicar.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Entrada)
+                query_aplicar.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                query_aplicar.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                query_aplicar.Param(New TValue(_Cols.Ajuste_Id), TTipoParamSP.Input)
+                query_aplicar.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
 
 
                 If Not query_aplicar.Execute() Then
@@ -612,7 +612,7 @@ Public Class TAjusteCosto
         Dim cantidad As TExpOperation
         Dim query As New TQuery(_Transaccion.Conexion)
         'sucursal de detalle
-        cantidad = New TExpOperation(New TField("A", "Articulo_Existencia"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New TField("A", "Detalle_Diferencia_Costo"), "Detalle_Costo_Total")
+        cantidad = New TExpOperation(New TField("A", "Articulo_Existencia"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New TField("A", "Detalle_Diferencia_Costo"), "Detalle_Costo_Total")
         query.Selected(New TField("A", "Emp_id"))
         query.Selected(New TField("A", "Suc_id"))
         query.Selected(New TField("A", "Suc_id_detalle"))
@@ -681,7 +681,7 @@ Public Class TAjusteCosto
         Dim cantidad As TExpOperation
         Dim query As New TQuery(_Transaccion.Conexion)
         'sucursal de detalle
-        cantidad = New TExpOperation(New TField("A", "Articulo_Existencia"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New TField("A", "Detalle_Diferencia_Costo"), "Detalle_Costo_Total")
+        cantidad = New TExpOperation(New TField("A", "Articulo_Existencia"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New TField("A", "Detalle_Diferencia_Costo"), "Detalle_Costo_Total")
         query.Selected(New TField("A", "Emp_id"))
         query.Selected(New TField("A", "Suc_id"))
         query.Selected(New TField("A", "Suc_id_detalle"))

@@ -93,7 +93,7 @@ Public Class TBoletaCEDI
 			modate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 			modate.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
 			modate.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
-			modate.Where(New TField("", "conteo_id"), OperadoresFiltros.In, New TConjunto(lstr))
+			modate.Where(New TField("", "conteo_id"), OperadoresFiltros.En, New TConjunto(lstr))
 			If modate.Execute Then
 				Return True
 			Else
@@ -244,7 +244,7 @@ Public Class TBoletaCEDI
 				Mod_conteo.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 				Mod_conteo.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(TConteoEntrada.Tipo_Conteo.Cedi))
 				Mod_conteo.Where(New TField("conteo_documento"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
-				Mod_conteo.Where(New TField("", "conteo_id"), OperadoresFiltros.In, New TConjunto(lstr))
+				Mod_conteo.Where(New TField("", "conteo_id"), OperadoresFiltros.En, New TConjunto(lstr))
 				If Not Mod_conteo.Execute Then
 					WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, Mod_conteo.MSG_Error, "INV_Conteo_Entrada_Encabezado")
 					_MsgError = Mod_conteo.MSG_Error
@@ -269,7 +269,7 @@ Public Class TBoletaCEDI
 		Try
 			' A left join keeps tickets that no user has applied yet. TIsNull then gives them an
 			' empty Usuario_Aplica.
-			Dim jnSeg As New TJoin(TTipoJoin.LEFT_JOIN, "Seg_Usuario", "U", True)
+			Dim jnSeg As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
 
 			jnSeg.Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Usuario_Aplica"))
 
@@ -674,8 +674,8 @@ Public Class TBoletaCEDI
 				que.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Estado))
 			End If
 			' Both ends of the range are inclusive and compared against Boleta_Fecha_Crea.
-			que.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-			que.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+			que.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+			que.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 			que.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 			que.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 			que.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -743,8 +743,8 @@ Public Class TBoletaCEDI
 
 			qAp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 			qAp.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-			qAp.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-			qAp.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+			qAp.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+			qAp.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 			qAp.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 			qAp.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 			qAp.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -779,8 +779,8 @@ Public Class TBoletaCEDI
 
 			qTo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 			qTo.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-			qTo.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-			qTo.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+			qTo.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+			qTo.Where(New TField("A", "Boleta_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 			qTo.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 			qTo.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 			qTo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -1302,7 +1302,7 @@ Public Class TBoletaCEDI
 	''' *_Hist tables.
 	''' </summary>
 	Private Function BuscarEnHistorico() As Boolean
-		Dim jnSeg As New TJoin(TTipoJoin.LEFT_JOIN, "Seg_Usuario", "U", True)
+		Dim jnSeg As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
 
 		jnSeg.Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Usuario_Aplica"))
 

@@ -55,18 +55,18 @@ Partial Public Class TBoletaExterior
             Dim vSp As New TStoreProcedure(_Transaccion.Conexion)
             vSp.SpName = "Inv_Boleta_Exterior_Aplicar"
 
-            vSp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Calculo_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Proveedor), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(pEsConsignacion), TTipoParamSP.Entrada)
+            vSp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Calculo_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Proveedor), TTipoParamSP.Input)
+            vSp.Param(New TValue(pEsConsignacion), TTipoParamSP.Input)
             ' Usuario_Aplica is not loaded from vDatos. It is sent with whatever value _Cols
             ' already holds.
-            vSp.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(vDatos("Detalle_Tipo_Cambio")), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(pMantenerTransito), TTipoParamSP.Entrada)
+            vSp.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
+            vSp.Param(New TValue(vDatos("Detalle_Tipo_Cambio")), TTipoParamSP.Input)
+            vSp.Param(New TValue(pMantenerTransito), TTipoParamSP.Input)
             If Not vSp.Execute() Then
                 Save_Msg(Me, vSp.MSG_Error, "Aplicar")
                 _MsgError = vSp.MSG_Error
@@ -101,13 +101,13 @@ Partial Public Class TBoletaExterior
             Dim vSp As New TStoreProcedure(_Transaccion.Conexion)
             vSp.SpName = "INV_Boleta_Exterior_Calcular"
 
-            vSp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.Entrada)
-            vSp.Param(New TValue(_Cols.Calculo_Id), TTipoParamSP.Entrada)
+            vSp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.Input)
+            vSp.Param(New TValue(_Cols.Calculo_Id), TTipoParamSP.Input)
             ' The fixed "EXTERIOR" difference type is passed as the sixth parameter.
-            vSp.Param(New TValue(_TipoDiferencia), TTipoParamSP.Entrada)
+            vSp.Param(New TValue(_TipoDiferencia), TTipoParamSP.Input)
 
             If Not vSp.Execute() Then
                 Save_Msg(Me, vSp.MSG_Error, "Calcular")
@@ -292,8 +292,8 @@ Partial Public Class TBoletaExterior
             Qry.Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' Only applied receipts ("AP") are listed.
             Qry.Where(New TField("E", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
-            Qry.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-            Qry.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+            Qry.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Qry.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
             Qry.Where(New TField("E", "Prov_id"), OperadoresFiltros.Igual, New TField("P", "Prov_id"))
 
             Qry.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TField("E", "Emp_id"))
@@ -301,7 +301,7 @@ Partial Public Class TBoletaExterior
             Qry.Where(New TField("D", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Bodega_Id"))
             Qry.Where(New TField("D", "Boleta_Id"), OperadoresFiltros.Igual, New TField("E", "Boleta_Id"))
             Qry.Where(New TField("D", "Articulo_id"), OperadoresFiltros.Igual, New TValue(Articulo.Col.Articulo_Id))
-            Qry.OrdenBy("E", "Boleta_Fecha_Aplica", TipoOrden.Desc)
+            Qry.OrdenBy("E", "Boleta_Fecha_Aplica", TipoOrden.Descendente)
 
 
             If Qry.Open Then

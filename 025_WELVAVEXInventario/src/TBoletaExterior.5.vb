@@ -121,7 +121,7 @@ Partial Public Class TBoletaExterior
 
             ' With the inner join, lots whose article is missing from Articulo_Info are
             ' dropped.
-            Dim mJoinArticulo As TJoin = New TJoin(TTipoJoin.INNER_, "Articulo_Info", "B", True)
+            Dim mJoinArticulo As TJoin = New TJoin(TTipoJoin.Inner, "Articulo_Info", "B", True)
 
             mJoinArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             mJoinArticulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))

@@ -150,14 +150,14 @@ Partial Public Class TBoletaExterior
         Try
             ' Inner join, so a line whose article has no Articulo_Info row for this company is
             ' left out of the result.
-            Dim join As New TJoin(TTipoJoin._INNER, "Articulo_Info", "B", True)
+            Dim join As New TJoin(TTipoJoin.Inner, "Articulo_Info", "B", True)
             join.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             join.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' The lot table is matched by receipt and article, not by Detalle_Id, so a line
             ' appears once for each lot row of the same article. Being a left join, a line with
             ' no lot row is kept with the default lot values.
-            Dim join1 As New TJoin(TTipoJoin._LEFT, "Boleta_Exterior_Detalle_Lote", "C", True)
+            Dim join1 As New TJoin(TTipoJoin.Left, "Boleta_Exterior_Detalle_Lote", "C", True)
             join1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             join1.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             join1.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
@@ -166,7 +166,7 @@ Partial Public Class TBoletaExterior
 
             ' Uses the same alias C as join1. Only one of the two is attached, so the selected lot
             ' columns resolve either way.
-            Dim join1Hist As New TJoin(TTipoJoin._LEFT, "Boleta_Exterior_Detalle_Lote_Hist", "C", True)
+            Dim join1Hist As New TJoin(TTipoJoin.Left, "Boleta_Exterior_Detalle_Lote_Hist", "C", True)
             join1Hist.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             join1Hist.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             join1Hist.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))

@@ -42,15 +42,15 @@ Partial Public Class TBoletaExterior
         Q.Selected(New TField("A", "Boleta_Subtotal_Dolar"))
         Q.From(New TFrom("Boleta_Exterior_Encabezado_Hist", "A", True))
         Q.From(New TFrom("Calculo_Encabezado", "B", True))
-        Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-        Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-        Q.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Bodega_Id))
-        Q.Where(New TField("A", "Boleta_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Boleta_Id))
+        Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        Q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        Q.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+        Q.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
         ' These conditions act as an inner join: a receipt with no matching cost calculation for
         ' its company and branch is not found.
-        Q.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        Q.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        Q.Where(New TField("B", "Calculo_Id"), OperadoresFiltros._Igual, New TField("A", "Calculo_Id"))
+        Q.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Q.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        Q.Where(New TField("B", "Calculo_Id"), OperadoresFiltros.Igual, New TField("A", "Calculo_Id"))
         If (Q.Open = True) Then
             ' With no rows, _Eof and the loaded data stay as they were.
             If (Q.RowCount > 0) Then

@@ -17,8 +17,8 @@ Partial Public Class TBoletaLocal
             ' Dif_Costo is Detalle_Dif_Costo times Boleta_Scaneo; 2.5 and 4 give 10.
             ' Dif_Bonificacion is built the same way. Both are only selected in the branch for
             ' kinds other than BONI and NOTACOSTO.
-            Dim OpG1 As New TExpOperation(New TField("G", "Detalle_Dif_Costo"), OperacionExp.Producto, New TField("G", "Boleta_Scaneo"), "Dif_Costo")
-            Dim OpG2 As New TExpOperation(New TField("G", "Detalle_Dif_Bonif_Monto"), OperacionExp.Producto, New TField("G", "Boleta_Scaneo"), "Dif_Bonificacion")
+            Dim OpG1 As New TExpOperation(New TField("G", "Detalle_Dif_Costo"), OperacionExp.Mult, New TField("G", "Boleta_Scaneo"), "Dif_Costo")
+            Dim OpG2 As New TExpOperation(New TField("G", "Detalle_Dif_Bonif_Monto"), OperacionExp.Mult, New TField("G", "Boleta_Scaneo"), "Dif_Bonificacion")
 
             With pQuery
                 ' Constant columns tag every row with the kind it was built for.
@@ -87,7 +87,7 @@ Partial Public Class TBoletaLocal
                         ' Net cost is Detalle_Nota_Costo_Bruto minus
                         ' Detalle_Nota_Costo_Descuento; 100 and 15 give 85. The NOTACOSTO
                         ' filter below keeps only lines where this difference is not zero.
-                        .Selected(New TExpOperation(New TField("E", "Detalle_Nota_Costo_Bruto"), OperacionExp.Diferencia, New TField("E", "Detalle_Nota_Costo_Descuento"), "Detalle_Costo_Neto"))
+                        .Selected(New TExpOperation(New TField("E", "Detalle_Nota_Costo_Bruto"), OperacionExp.Resta, New TField("E", "Detalle_Nota_Costo_Descuento"), "Detalle_Costo_Neto"))
                         .Selected(New TField("E", "Detalle_Nota_Costo_Impuesto", "Detalle_Impuesto"))
                         .Selected(New TValue(0, "Detalle_Subtotal_Neto"))
                         .Selected(New TValue(0, "Detalle_Gasto"))
@@ -173,18 +173,18 @@ Partial Public Class TBoletaLocal
                 ' The other kinds keep only lines whose chosen quantity is not zero.
                 Select Case pTipo
                     Case "NOTA"
-                        .Where(New TField("G", "Detalle_Nota"), OperadoresFiltros.Distinto, New TValue(0))
+                        .Where(New TField("G", "Detalle_Nota"), OperadoresFiltros.Diferente, New TValue(0))
                     Case "FALT"
-                        .Where(New TField("G", "Detalle_Faltante"), OperadoresFiltros.Distinto, New TValue(0))
+                        .Where(New TField("G", "Detalle_Faltante"), OperadoresFiltros.Diferente, New TValue(0))
                     Case "DEVO"
-                        .Where(New TField("G", "Detalle_Devolucion"), OperadoresFiltros.Distinto, New TValue(0))
+                        .Where(New TField("G", "Detalle_Devolucion"), OperadoresFiltros.Diferente, New TValue(0))
                     Case "BONI"
-                        .Where(New TField("G", "Boleta_Bonificacion"), OperadoresFiltros.Distinto, New TValue(0))
+                        .Where(New TField("G", "Boleta_Bonificacion"), OperadoresFiltros.Diferente, New TValue(0))
                         ' Bonus lines are listed only when Boleta_Bonifica_CalcIV is 1 as well
                         ' as having a non-zero bonus.
                         .Where(New TField("G", "Boleta_Bonifica_CalcIV"), OperadoresFiltros.Igual, New TValue(1))
                     Case "NOTACOSTO"
-                        .Where(New TExpOperation(New TField("E", "Detalle_Nota_Costo_Bruto"), OperacionExp.Diferencia, New TField("E", "Detalle_Nota_Costo_Descuento")), OperadoresFiltros.Distinto, New TValue(0))
+                        .Where(New TExpOperation(New TField("E", "Detalle_Nota_Costo_Bruto"), OperacionExp.Resta, New TField("E", "Detalle_Nota_Costo_Descuento")), OperadoresFiltros.Diferente, New TValue(0))
                 End Select
 
             End With

@@ -146,9 +146,9 @@ Partial Public Class TBoletaLocal
             ' These are left joins, so a slip with no detail lines, warehouse or supplier still
             ' appears. In that case the missing names and the sum come back as null rather than
             ' the row being dropped.
-            Dim joinBoletDetalle As New TJoin(TTipoJoin.LeftJoin, "Boleta_Local_Detalle", "D")
-            Dim joinBodega As New TJoin(TTipoJoin.LeftJoin, "Bodega", "B")
-            Dim joinProveedor As New TJoin(TTipoJoin.LeftJoin, "Proveedor", "C")
+            Dim joinBoletDetalle As New TJoin(TTipoJoin.Left, "Boleta_Local_Detalle", "D")
+            Dim joinBodega As New TJoin(TTipoJoin.Left, "Bodega", "B")
+            Dim joinProveedor As New TJoin(TTipoJoin.Left, "Proveedor", "C")
 
             ' All four key columns are needed to tie a detail line to its own slip. Leaving one
             ' out would pull in lines from other slips and inflate the sum.

@@ -53,8 +53,8 @@ Partial Public Class TBoletaLocal
             Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
             ' The status filter applies to whichever header table was chosen above.
             Sql.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Estado))
-            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
             Sql.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProveedor))
 
             ' The warehouse is matched on company, branch and id. These equality conditions act as
@@ -71,7 +71,7 @@ Partial Public Class TBoletaLocal
             ' A slip whose user has no Seg_Usuario row does not appear in the list.
             Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("D", "Usuario_Id"))
 
-            Sql.OrdenBy("A", "Boleta_Id", TipoOrden.Asc)
+            Sql.OrdenBy("A", "Boleta_Id", TipoOrden.Ascendente)
 
             ' On failure neither Clear nor Initialize runs, so the previous result and the filter
             ' values stay in place.
@@ -147,8 +147,8 @@ Partial Public Class TBoletaLocal
 
             Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            Sql.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
             Sql.Where(New TField("A", "Prov_id"), OperadoresFiltros.Igual, New TValue(pProveedor))
 
             Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -199,8 +199,8 @@ Partial Public Class TBoletaLocal
 
             Sql_AP_DI_IN.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             Sql_AP_DI_IN.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            Sql_AP_DI_IN.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pFecha_Inicial))
-            Sql_AP_DI_IN.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pFecha_Final))
+            Sql_AP_DI_IN.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            Sql_AP_DI_IN.Where(New TField("A", "Boleta_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
             Sql_AP_DI_IN.Where(New TField("A", "Prov_id"), OperadoresFiltros.Igual, New TValue(pProveedor))
 
             Sql_AP_DI_IN.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -218,7 +218,7 @@ Partial Public Class TBoletaLocal
             ' dropped as well.
             Sql_AP_DI_IN.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("E", "Orden_Id"))
 
-            Sql_AP_DI_IN.OrdenBy("A", "Boleta_Id", TipoOrden.Asc)
+            Sql_AP_DI_IN.OrdenBy("A", "Boleta_Id", TipoOrden.Ascendente)
 
             ' History rows are added first, then current rows.
             sql_01.AddSql(Sql)

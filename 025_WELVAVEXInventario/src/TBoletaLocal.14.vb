@@ -32,16 +32,16 @@ Partial Public Class TBoletaLocal
             Qnohist.Selected(New TField("A", "Boleta_Id"))
             Qnohist.From(New TFrom("Boleta_Local_Encabezado", "A", True))
             Qnohist.From(New TFrom("Boleta_Local_Detalle", "B", True))
-            Qnohist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-            Qnohist.Where(New TField("A", "Prov_Id"), OperadoresFiltros.opIgual, New TValue(pProv_Id))
-            Qnohist.Where(New TField("B", "Detalle_Num_Factura"), OperadoresFiltros.opIgual, New TValue(pNum_Factura))
+            Qnohist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Qnohist.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            Qnohist.Where(New TField("B", "Detalle_Num_Factura"), OperadoresFiltros.Igual, New TValue(pNum_Factura))
             ' Slips in state "AN" are left out of both halves of the union.
-            Qnohist.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.opDiferente, New TValue("AN"))
+            Qnohist.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Diferente, New TValue("AN"))
             If pBoleta <> 0 Then
-                Qnohist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opDiferente, New TValue(pBoleta))
+                Qnohist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Diferente, New TValue(pBoleta))
             End If
-            Qnohist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            Qnohist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opIgual, New TField("B", "Boleta_Id"))
+            Qnohist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Qnohist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TField("B", "Boleta_Id"))
 
             ' The archive half also filters and joins on Suc_Id.
             Qhist.Distinct = True
@@ -49,17 +49,17 @@ Partial Public Class TBoletaLocal
             Qhist.Selected(New TField("A", "Boleta_Id"))
             Qhist.From(New TFrom("Boleta_Local_Encabezado_Hist", "A", True))
             Qhist.From(New TFrom("Boleta_Local_Detalle_Hist", "B", True))
-            Qhist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-            Qhist.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSuc_Id))
-            Qhist.Where(New TField("A", "Prov_Id"), OperadoresFiltros.opIgual, New TValue(pProv_Id))
-            Qhist.Where(New TField("B", "Detalle_Num_Factura"), OperadoresFiltros.opIgual, New TValue(pNum_Factura))
-            Qhist.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.opDiferente, New TValue("AN"))
+            Qhist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Qhist.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            Qhist.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            Qhist.Where(New TField("B", "Detalle_Num_Factura"), OperadoresFiltros.Igual, New TValue(pNum_Factura))
+            Qhist.Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Diferente, New TValue("AN"))
             If pBoleta <> 0 Then
-                Qhist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opDiferente, New TValue(pBoleta))
+                Qhist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Diferente, New TValue(pBoleta))
             End If
-            Qhist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TField("B", "Emp_Id"))
-            Qhist.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TField("B", "Suc_Id"))
-            Qhist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opIgual, New TField("B", "Boleta_Id"))
+            Qhist.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Qhist.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            Qhist.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TField("B", "Boleta_Id"))
             ' With this False the halves are combined as a plain UNION, so a pair of invoice
             ' number and slip id found in both tables comes back once.
             Consulta.Aplicar_Union_All = False
@@ -124,15 +124,15 @@ Partial Public Class TBoletaLocal
         Qry.From(New TFrom("Boleta_Local_Encabezado_Hist", "A", True))
         Qry.From(New TFrom("Proveedor", "B", True))
         Qry.From(New TFrom("Orden_Local_Encabezado", "C", True))
-        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-        Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Id))
-        Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Boleta_Id))
-        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-        Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIgual, New TField("A", "Prov_Id"))
-        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-        Qry.Where(New TField("C", "Suc_Id"), OperadoresFiltros.opIgual, New TField("A", "Suc_Id"))
-        Qry.Where(New TField("C", "Orden_Id"), OperadoresFiltros.opIgual, New TField("A", "Orden_Id"))
+        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+        Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
+        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qry.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        Qry.Where(New TField("C", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
 
         If Qry.Open() Then
             If Qry.RowCount > 0 Then
@@ -197,15 +197,15 @@ Partial Public Class TBoletaLocal
         Qry.From(New TFrom("Boleta_Local_Encabezado_Hist", "A", True))
         Qry.From(New TFrom("Proveedor", "B", True))
         Qry.From(New TFrom("Orden_Local_Encabezado", "C", True))
-        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-        Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Id))
-        Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Boleta_Id))
-        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-        Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIgual, New TField("A", "Prov_Id"))
-        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-        Qry.Where(New TField("C", "Suc_Id"), OperadoresFiltros.opIgual, New TField("A", "Suc_Id"))
-        Qry.Where(New TField("C", "Orden_Id"), OperadoresFiltros.opIgual, New TField("A", "Orden_Id"))
+        Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+        Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+        Qry.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qry.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
+        Qry.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        Qry.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        Qry.Where(New TField("C", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
 
         If Qry.Open() Then
             If Qry.RowCount > 0 Then
@@ -240,8 +240,8 @@ Partial Public Class TBoletaLocal
             Dim Qry As New TQuery(_Transaccion.Conexion)
             Qry.Selected(New TField("A", "Articulo_Id"))
             Qry.From(New TFrom("Articulo_Equivalente", "A", True))
-            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_id))
-            Qry.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.opIgual, New TValue(pArt_id))
+            Qry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            Qry.Where(New TField("A", "Equivalente_Id"), OperadoresFiltros.Igual, New TValue(pArt_id))
             If Qry.Open() Then
                 If Qry.RowCount > 0 Then
                     ' Only the first row is used if several rows match. A DBNull Articulo_Id makes
@@ -286,10 +286,10 @@ Partial Public Class TBoletaLocal
             Qry.Selected(New TField("A", "Factura_Gasto"))
             Qry.Selected(New TField("A", "Factura_Total"))
             Qry.From(New TFrom("Boleta_Local_Fact_Enc", "A", True))
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Boleta_Id))
-            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Id))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Qry.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
             If Qry.Open() Then
                 Qry.Data.TableName = "Facturas"
                 ' Zero invoice rows still counts as success.

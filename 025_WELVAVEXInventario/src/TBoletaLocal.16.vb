@@ -23,14 +23,14 @@ Partial Public Class TBoletaLocal
 
         Try
             'Filtro
-            Dim _Join_1 As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_Info", "B", True)
+            Dim _Join_1 As New TJoin(TTipoJoin.Inner, "Articulo_Info", "B", True)
             ' All joins are INNER, so a line with no matching product row or lot row is left out
             ' of the result.
             _Join_1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             _Join_1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             'Detalle Lote
-            Dim _Join_2 As New TJoin(TTipoJoin.INNER_JOIN, "Boleta_Local_Detalle_Lote", "C", True)
+            Dim _Join_2 As New TJoin(TTipoJoin.Inner, "Boleta_Local_Detalle_Lote", "C", True)
             _Join_2.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             _Join_2.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             _Join_2.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
@@ -39,7 +39,7 @@ Partial Public Class TBoletaLocal
 
             ' Both lot joins use alias "C" so the shared lot columns resolve in either branch;
             ' only one of _Join_2 or _Join_3 is added to the query.
-            Dim _Join_3 As New TJoin(TTipoJoin.INNER_JOIN, "Boleta_Local_Detalle_Lote_Hist", "C", True)
+            Dim _Join_3 As New TJoin(TTipoJoin.Inner, "Boleta_Local_Detalle_Lote_Hist", "C", True)
             _Join_3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             _Join_3.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             _Join_3.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))

@@ -127,7 +127,7 @@ Partial Public Class TBoletaLocal
             End If
             Up.Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(pTipo))
             ' Only the counts named in the "Conteos" table are updated.
-            Up.Where(New TField("", "conteo_id"), OperadoresFiltros.Dentro_de, New TConjunto(w_ids))
+            Up.Where(New TField("", "conteo_id"), OperadoresFiltros.En, New TConjunto(w_ids))
 
             If Up.Execute Then
                 Return True

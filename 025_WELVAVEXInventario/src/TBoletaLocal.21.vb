@@ -120,14 +120,14 @@ Partial Public Class TBoletaLocal
         Dim _SQL As New TQuery(_Transaccion.Conexion)
         ' The tax amount is worked out per row as (Costo_Bruto - Descuento) / 100 *
         ' Impuesto_Porcentaje. For example, a base of 200 at 13 percent gives 26.
-        Dim _Impuesto_Monto As New TExpOperation(New TValue((_ColsDetalle.Costo_Bruto - _ColsDetalle.Descuento) / 100), OperacionExp.Producto, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
+        Dim _Impuesto_Monto As New TExpOperation(New TValue((_ColsDetalle.Costo_Bruto - _ColsDetalle.Descuento) / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
 
         ' Constant columns are cast so the result has the typed columns of the line's tax table.
-        _SQL.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.INTEGER, "Emp_Id"))
-        _SQL.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.INTEGER, "Suc_Id"))
-        _SQL.Selected(New TCast(New TValue(0, "Orden_Id"), TypeField.LONG, "Orden_Id"))
+        _SQL.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int, "Emp_Id"))
+        _SQL.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int, "Suc_Id"))
+        _SQL.Selected(New TCast(New TValue(0, "Orden_Id"), TypeField.Int, "Orden_Id"))
         _SQL.Selected(New TValue(_ColsDetalle.Articulo_Id, "Articulo_Id"))
-        _SQL.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.INTEGER, "Detalle_Id"))
+        _SQL.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int, "Detalle_Id"))
         _SQL.Selected(New TIsNull(New TField("B", "Impuesto_Id", "Id"), New TValue(0), "Id"))
         _SQL.Selected(New TCast(New TValue(_ColsDetalle.Costo_Bruto - _ColsDetalle.Descuento, "Detalle_CostoConDesc"), TypeField.Float, "Detalle_CostoConDesc"))
         _SQL.Selected(New TIsNull(New TField("B", "Impuesto_Porcentaje", "Detalle_Impuesto_Porc"), New TValue(0), "Detalle_Impuesto_Porc"))

@@ -32,7 +32,7 @@ Partial Public Class TBoletaLocal
             QrFact.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             QrFact.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Param.Sucursales))
             QrFact.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
-            QrFact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
+            QrFact.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             ' FechaHasta is moved forward one day so invoices stamped at any time on the last
             ' day match. With <, a row stamped exactly at midnight of the next day does not
             ' match.

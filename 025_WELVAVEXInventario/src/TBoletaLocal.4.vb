@@ -47,10 +47,10 @@ Partial Public Class TBoletaLocal
 
       Sql.From(New TFrom("Boleta_Local_Fact_Enc", "A", True))
 
-      Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-      Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-      Sql.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Boleta_Id))
-      Sql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Id))
+      Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Sql.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+      Sql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
       DCB.Selected(New TValue(1, "Tipo"))
       DCB.Selected(New TField("A", "Emp_Id"))
@@ -74,10 +74,10 @@ Partial Public Class TBoletaLocal
 
       DCB.From(New TFrom("Boleta_Local_Fact_Enc", "A", True))
 
-      DCB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-      DCB.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-      DCB.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Boleta_Id))
-      DCB.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Id))
+      DCB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      DCB.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      DCB.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+      DCB.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
 
       NTD.Selected(New TValue(2, "Tipo"))
@@ -103,10 +103,10 @@ Partial Public Class TBoletaLocal
 
       NTD.From(New TFrom("Boleta_Local_Fact_Enc", "A", True))
 
-      NTD.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-      NTD.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-      NTD.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Boleta_Id))
-      NTD.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Id))
+      NTD.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      NTD.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      NTD.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+      NTD.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
 
       Dtll.Selected(New TValue(3, "Tipo"))
@@ -133,10 +133,10 @@ Partial Public Class TBoletaLocal
 
       Dtll.From(New TFrom("Boleta_Local_Fact_Enc", "A", True))
 
-      Dtll.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-      Dtll.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-      Dtll.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Boleta_Id))
-      Dtll.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Id))
+      Dtll.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+      Dtll.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+      Dtll.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
+      Dtll.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
 
       ' The empty alias orders by result column names. Rows come out by Factura_Id, then Tipo, so
       ' each invoice's rows are grouped in order 0 to 3.
@@ -181,9 +181,9 @@ Partial Public Class TBoletaLocal
 
       Sql.From(New TFrom("Impuesto", "A", True))
 
-      Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
+      Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
       ' Only taxes flagged as applying to purchases are listed.
-      Sql.Where(New TField("A", "Impuesto_Aplica_Compra"), OperadoresFiltros.Equal, New TValue(1))
+      Sql.Where(New TField("A", "Impuesto_Aplica_Compra"), OperadoresFiltros.Igual, New TValue(1))
 
       If Sql.Open Then
         Sql.Data.TableName = "Impuestos"
@@ -248,15 +248,15 @@ Partial Public Class TBoletaLocal
       SpAplicarBoletaLocal.SpName = "Inv_Boleta_Local_Aplicar"
 
       ' Parameters are positional, so this order must match the stored procedure's parameter list.
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Prov_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Agencia_Id), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.InputOuput)
-      SpAplicarBoletaLocal.Param(New TValue(pMantenerTransito), TTipoParamSP.InputOuput)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Boleta_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Prov_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Agencia_Id), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Output)
+      SpAplicarBoletaLocal.Param(New TValue(pMantenerTransito), TTipoParamSP.Output)
 
       If Not SpAplicarBoletaLocal.Execute Then
         Save_Msg(Me, SpAplicarBoletaLocal.MSG_Error, "Aplicar")
@@ -291,10 +291,10 @@ Partial Public Class TBoletaLocal
         .SetValue("Boleta_Fecha_Aplica", New TValue(Now))
         .SetValue("Boleta_Usuario_Aplica", New TValue(_Cols.Usuario_Aplica))
 
-        .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        .Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-        .Where(New TField("Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Id))
-        .Where(New TField("Boleta_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Boleta_Id))
+        .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        .Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+        .Where(New TField("Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_Id))
 
         ' A failed Execute must throw so the catch rolls back the transaction.
         If Not .Execute() Then
@@ -312,9 +312,9 @@ Partial Public Class TBoletaLocal
         ' writing it back.
         .SetValue("Orden_Contador", New TExpOperation(New TField("Orden_Contador"), OperacionExp.Suma, New TValue(1)))
 
-        .Where(New TField("Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        .Where(New TField("Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-        .Where(New TField("Orden_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Orden_Id))
+        .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+        .Where(New TField("Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
 
         If Not .Execute() Then
           Throw New Exception(.MSG_Error)

@@ -142,7 +142,7 @@ Partial Public Class TBoletaLocal
       Q1.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
       ' Matches the scanned value against the article name joined with its code, so either part
       ' can hit.
-      Q1.Where(New TField("B", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.[Like], New TConjunto(_ColsDetalle.Articulo_Id))
+      Q1.Where(New TField("B", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(_ColsDetalle.Articulo_Id))
       Q1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
       Q1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
       Q1.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -181,7 +181,7 @@ Partial Public Class TBoletaLocal
           Q1.From(New TFrom("Articulo_x_Bodega", "AB", True))
           Q1.From(New TFrom("Articulo_x_Sucursal", "AXS", True))
           Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-          Q1.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.[Like], New TConjunto(_ColsDetalle.Articulo_Id))
+          Q1.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(_ColsDetalle.Articulo_Id))
           Q1.Where(New TField("APA", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
           Q1.Where(New TField("APA", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
           ' Only articles offered by the slip's supplier and agency qualify.

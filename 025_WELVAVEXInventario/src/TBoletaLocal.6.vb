@@ -61,17 +61,17 @@ Partial Public Class TBoletaLocal
             Sql.From(New TFrom("Orden_Local_Detalle", "A", True))
             Sql.From(New TFrom("Orden_Local_Encabezado", "C", True))
             Sql.From(New TFrom("Articulo", "B", True))
-            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Sql.Where(New TField("A", "Orden_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Orden_Id))
+            Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Sql.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
             ' This item filter is repeated in the catalogue query. Change both together, or a
             ' fallback can find items the order lookup would not.
-            Sql.Where(New TField("B", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros._In, New TConjunto(_ColsDetalle.Articulo_Id))
-            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
-            Sql.Where(New TField("C", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            Sql.Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            Sql.Where(New TField("C", "Orden_Id"), OperadoresFiltros._Igual, New TField("A", "Orden_Id"))
+            Sql.Where(New TField("B", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.En, New TConjunto(_ColsDetalle.Articulo_Id))
+            Sql.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sql.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+            Sql.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Sql.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Sql.Where(New TField("C", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
             If Sql.Open() Then
                 If Sql.RowCount > 0 Then
                     ' This path adds its table without calling Clear(), unlike the catalogue path
@@ -103,25 +103,25 @@ Partial Public Class TBoletaLocal
                     Sql.From(New TFrom("Articulo_x_Bodega", "AB", True))
                     Sql.From(New TFrom("Articulo_x_Sucursal", "AXS", True))
 
-                    Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-                    Sql.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros._In, New TConjunto(_ColsDetalle.Articulo_Id))
+                    Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    Sql.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.En, New TConjunto(_ColsDetalle.Articulo_Id))
 
-                    Sql.Where(New TField("APA", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
-                    Sql.Where(New TField("APA", "Articulo_id"), OperadoresFiltros._Igual, New TField("A", "Articulo_id"))
+                    Sql.Where(New TField("APA", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                    Sql.Where(New TField("APA", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
                     ' Only items carried by the slip's own supplier and agency are found. An item
                     ' from another supplier ends in the not-found path.
-                    Sql.Where(New TField("APA", "Prov_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Prov_Id))
-                    Sql.Where(New TField("APA", "Agencia_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Agencia_Id))
+                    Sql.Where(New TField("APA", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
+                    Sql.Where(New TField("APA", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Agencia_Id))
 
-                    Sql.Where(New TField("AB", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
-                    Sql.Where(New TField("AB", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
-                    Sql.Where(New TField("AB", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
+                    Sql.Where(New TField("AB", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                    Sql.Where(New TField("AB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+                    Sql.Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
-                    Sql.Where(New TField("AXS", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
+                    Sql.Where(New TField("AXS", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
                     ' The branch link joins through AB, whose branch is tied to the slip's branch,
                     ' so both rows belong to that branch.
-                    Sql.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros._Igual, New TField("AB", "Suc_Id"))
-                    Sql.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+                    Sql.Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("AB", "Suc_Id"))
+                    Sql.Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
                     If Sql.Open Then
                         If Sql.RowCount > 0 Then
@@ -186,29 +186,29 @@ Partial Public Class TBoletaLocal
             sql.From(New TFrom("Boleta_Local_Detalle_Hist", "D", True))
             sql.From(New TFrom("Articulo", "A", True))
 
-            sql.Where(New TField("P", "Emp_id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            sql.Where(New TField("E", "Emp_id"), OperadoresFiltros._Igual, New TField("P", "Emp_id"))
-            sql.Where(New TField("E", "Suc_id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
+            sql.Where(New TField("P", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            sql.Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("P", "Emp_id"))
+            sql.Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' Only slips in state "AP" are listed. Slips in any other state are left out.
-            sql.Where(New TField("E", "Boleta_Estado"), OperadoresFiltros._Igual, New TValue("AP"))
-            sql.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros._Mayor_o_Igual, New TValue(Param.FechaDesde))
+            sql.Where(New TField("E", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
+            sql.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
             ' The end date is exclusive at the next day, so a slip applied at any time on the end
             ' day is kept. A plain <= FechaHasta would drop it whenever the stored time is past
             ' midnight.
-            sql.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros._Menor, New TValue(Param.FechaHasta.AddDays(1)))
-            sql.Where(New TField("E", "Prov_id"), OperadoresFiltros._Igual, New TField("P", "Prov_id"))
+            sql.Where(New TField("E", "Boleta_Fecha_Aplica"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
+            sql.Where(New TField("E", "Prov_id"), OperadoresFiltros.Igual, New TField("P", "Prov_id"))
 
-            sql.Where(New TField("D", "Emp_id"), OperadoresFiltros._Igual, New TField("E", "Emp_id"))
-            sql.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField("E", "Suc_Id"))
-            sql.Where(New TField("D", "Bodega_Id"), OperadoresFiltros._Igual, New TField("E", "Bodega_Id"))
-            sql.Where(New TField("D", "Boleta_Id"), OperadoresFiltros._Igual, New TField("E", "Boleta_Id"))
-            sql.Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            sql.Where(New TField("D", "Emp_id"), OperadoresFiltros.Igual, New TField("E", "Emp_id"))
+            sql.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
+            sql.Where(New TField("D", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Bodega_Id"))
+            sql.Where(New TField("D", "Boleta_Id"), OperadoresFiltros.Igual, New TField("E", "Boleta_Id"))
+            sql.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            sql.Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
+            sql.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ' The item filter uses the id held after ListKey, not Param.Articulo directly.
-            sql.Where(New TField("D", "Articulo_id"), OperadoresFiltros._Igual, New TValue(Art.Col.Articulo_Id))
+            sql.Where(New TField("D", "Articulo_id"), OperadoresFiltros.Igual, New TValue(Art.Col.Articulo_Id))
 
-            sql.OrdenBy("E", "Boleta_Fecha_Aplica", TipoOrden.Desc)
+            sql.OrdenBy("E", "Boleta_Fecha_Aplica", TipoOrden.Descendente)
 
             If sql.Open Then
                 ' An empty table is still added, so callers get a table either way and should

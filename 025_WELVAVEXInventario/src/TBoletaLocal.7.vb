@@ -41,9 +41,9 @@ Partial Public Class TBoletaLocal
                 ' The product goes out under the original column name Detalle_Dif_Costo, so report
                 ' consumers see the scaled value. When Boleta_Scaneo is 0, the reported difference
                 ' is 0.
-                .Selected(New TExpOperation(New TField("A", "Detalle_Dif_Costo"), OperacionExp.Multiplicacion,
+                .Selected(New TExpOperation(New TField("A", "Detalle_Dif_Costo"), OperacionExp.Mult,
                                             New TField("A", "Boleta_Scaneo"), "Detalle_Dif_Costo"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Dif_Bonif_Monto"), OperacionExp.Multiplicacion,
+                .Selected(New TExpOperation(New TField("A", "Detalle_Dif_Bonif_Monto"), OperacionExp.Mult,
                                             New TField("A", "Boleta_Scaneo"), "Detalle_Dif_Bonif_Monto"))
                 ' Boletas in state "AP" are read from the history table. Every other state reads
                 ' the live table.
@@ -217,7 +217,7 @@ Partial Public Class TBoletaLocal
             _Qry.Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             ' Sucursal rows with Suc_Id 0 are excluded, so invoices whose Cedi_id is 0 are not
             ' listed.
-            _Qry.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dif, New TValue(0))
+            _Qry.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             _Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             _Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
@@ -264,10 +264,10 @@ Partial Public Class TBoletaLocal
 
             ' Parameters are positional. They must stay in the procedure's order: Emp_Id, Suc_Id,
             ' Pedido, Usuario_Id.
-            _Sp.Param(New TValue(pEmp_Id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(pSuc_Id), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(pPedido), TTipoParamSP.Entrada)
-            _Sp.Param(New TValue(pUsuario_Id), TTipoParamSP.Entrada)
+            _Sp.Param(New TValue(pEmp_Id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(pSuc_Id), TTipoParamSP.Input)
+            _Sp.Param(New TValue(pPedido), TTipoParamSP.Input)
+            _Sp.Param(New TValue(pUsuario_Id), TTipoParamSP.Input)
 
             If _Sp.Execute Then
                 ' If the procedure returns no rows, the call still returns True and _Cols.Orden_Id

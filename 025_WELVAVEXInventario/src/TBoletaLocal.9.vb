@@ -36,7 +36,7 @@ Partial Public Class TBoletaLocal
                 tablaBodegaDetLote = "Boleta_Local_Detalle_Lote"
             End If
 
-            Dim Join1 As New TJoin(TTipoJoin.Left_Join, tablaBodegaDetLote, "B", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, tablaBodegaDetLote, "B", True)
             Join1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Join1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             Join1.Where(New TField("A", "Lote_Numero"), OperadoresFiltros.Igual, New TField("B", "Lote_Numero"))
@@ -96,7 +96,7 @@ Partial Public Class TBoletaLocal
             End If
             ' Together with the left join, this keeps only lots not already on this receipt,
             ' so no lot appears in both halves of the union.
-            cmd_DetArticuloLote.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es, New TValue("NULL"))
+            cmd_DetArticuloLote.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue("NULL"))
 
             ' Only lots with state 1 are offered as new choices. Lots already on the receipt
             ' are listed whatever their state.

@@ -486,7 +486,7 @@ Partial Public Class TBoletaLocal
 
                 ' The update is limited to the ids collected above, so counts of the same type and
                 ' document that were not loaded stay as they are.
-                lConteos.Where(New AccesoDatos.TField("", "conteo_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.EnLista, New AccesoDatos.TConjunto(lsValores))
+                lConteos.Where(New AccesoDatos.TField("", "conteo_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(lsValores))
 
                 If Not lConteos.Execute Then
                     MENSAJES.Metodos.Save_Msg(Me, lConteos.MSG_Error, "INV_Conteo_Entrada_Encabezado")

@@ -297,7 +297,7 @@ Partial Public Class TCompraDirigida
 
 
             ' Lines come back in article-name order, not in Detalle_Id order.
-            Query.OrdenBy("A", "Articulo_Nombre", TipoOrden.ASC)
+            Query.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
             If Query.Open() Then
                 ' _Eof is True when no lines match. The empty result table is still added.
                 Me._Eof = (Query.RowCount <= 0)

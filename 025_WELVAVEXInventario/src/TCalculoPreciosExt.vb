@@ -130,10 +130,10 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             ' supplied by the caller.
             Sql.Where(New TField("A", "Calculo_Estado"), OperadoresFiltros.Igual, New TValue("AU"))
             ' Both date bounds are inclusive.
-            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
-            Sql.OrdenBy("A", "Calculo_Id", TipoOrden.Desc)
+            Sql.OrdenBy("A", "Calculo_Id", TipoOrden.Descendente)
             If Sql.Open Then
                 ' An empty result is still a success. _Eof reports that no rows were found.
                 _Eof = (Sql.RowCount <= 0)
@@ -198,10 +198,10 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             ' pEstado is compared exactly, so a value that differs in case or spacing from the
             ' stored state returns no rows.
             Sql.Where(New TField("A", "Calculo_Estado"), OperadoresFiltros.Igual, New TValue(pEstado))
-            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Sql.Where(New TField("A", "Calculo_Fecha_Autoriza"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
-            Sql.OrdenBy("A", "Calculo_Id", TipoOrden.Desc)
+            Sql.OrdenBy("A", "Calculo_Id", TipoOrden.Descendente)
             If Sql.Open Then
                 _Eof = (Sql.RowCount <= 0)
                 Me.Clear()
@@ -475,12 +475,12 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             ' 100). For example, 100 with Impuesto_Porc 15 gives 100 * 1.15 = 115. The alias
             ' reuses the column name AxS_PrecioN, and Modificar_Detalle reads it under that name
             ' to fill Detalle_Precio_ActualN.
-            Dim Expresion1 As New TExpOperation(New TField("C", "AxS_Precio1"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio1")
-            Dim Expresion2 As New TExpOperation(New TField("C", "AxS_Precio2"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio2")
-            Dim Expresion3 As New TExpOperation(New TField("C", "AxS_Precio3"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio3")
-            Dim Expresion4 As New TExpOperation(New TField("C", "AxS_Precio4"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio4")
-            Dim Expresion5 As New TExpOperation(New TField("C", "AxS_Precio5"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio5")
-            Dim Expresion6 As New TExpOperation(New TField("C", "AxS_Precio6"), OperacionExp.Multiplicar, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Dividir, New TValue(100))), "AxS_Precio6")
+            Dim Expresion1 As New TExpOperation(New TField("C", "AxS_Precio1"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio1")
+            Dim Expresion2 As New TExpOperation(New TField("C", "AxS_Precio2"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio2")
+            Dim Expresion3 As New TExpOperation(New TField("C", "AxS_Precio3"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio3")
+            Dim Expresion4 As New TExpOperation(New TField("C", "AxS_Precio4"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio4")
+            Dim Expresion5 As New TExpOperation(New TField("C", "AxS_Precio5"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio5")
+            Dim Expresion6 As New TExpOperation(New TField("C", "AxS_Precio6"), OperacionExp.Mult, New TExpOperation(New TValue(1), OperacionExp.Suma, New TExpOperation(New TField("A", "Impuesto_Porc"), OperacionExp.Div, New TValue(100))), "AxS_Precio6")
 
             Dim Sql As New TQuery(_Transaccion.Conexion)
             Sql.Selected(New TField("A", "Detalle_id"))
@@ -602,10 +602,10 @@ Public Class TCalculoPreciosExt : Inherits TManagerTable
             Sp.SpName = "Inv_Calculo_Precios_Aplicar"
             ' The parameters are passed by position, so their order (company, branch, calculation,
             ' user) must match the procedure's parameter order.
-            Sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-            Sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Entrada)
-            Sp.Param(New TValue(_Cols.Calculo_id), TTipoParamSP.Entrada)
-            Sp.Param(New TValue(pUsuario_id), TTipoParamSP.Entrada)
+            Sp.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            Sp.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            Sp.Param(New TValue(_Cols.Calculo_id), TTipoParamSP.Input)
+            Sp.Param(New TValue(pUsuario_id), TTipoParamSP.Input)
 
             If Sp.Execute Then
                 Return True

@@ -109,14 +109,14 @@ Public Class TCalculoPreciosLocal
             q.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
             ' Only header rows with a nonzero Bodega_Id, joined to a detail row with a nonzero
             ' Detalle_Id, count. A slip without such rows is reported as not existing.
-            q.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Desigual, New TValue(0))
+            q.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Diferente, New TValue(0))
             q.Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_id))
 
             q.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             q.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             q.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
             q.Where(New TField("B", "Boleta_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Id"))
-            q.Where(New TField("B", "Detalle_Id"), OperadoresFiltros.Desigual, New TValue(0))
+            q.Where(New TField("B", "Detalle_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
 
             If q.Open Then
@@ -187,12 +187,12 @@ Public Class TCalculoPreciosLocal
 
             q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             q.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-            q.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Desigual, New TValue(0))
-            q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Desigual, New TValue(0))
-            q.Where(New TField("A", "Detalle_Fecha"), OperadoresFiltros.Mayor_o_Igual, New TValue(Param.FechaDesde))
-            q.Where(New TField("A", "Detalle_Fecha"), OperadoresFiltros.Menor_o_Igual, New TValue(Param.FechaHasta))
+            q.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Diferente, New TValue(0))
+            q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Diferente, New TValue(0))
+            q.Where(New TField("A", "Detalle_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            q.Where(New TField("A", "Detalle_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
-            q.OrdenBy("A", "Boleta_id", TipoOrden.DESC)
+            q.OrdenBy("A", "Boleta_id", TipoOrden.Descendente)
 
             If q.Open Then
 
@@ -540,9 +540,9 @@ Public Class TCalculoPreciosLocal
                 ' Price = cost × (1 + margin / 100). With AxS_Ultimo_Costo 80 and Detalle_Margen1
                 ' 25: 80 × 1.25 = 100. A zero margin gives the cost itself, and a negative margin
                 ' gives a price below cost.
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto1"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto1"))
@@ -554,50 +554,50 @@ Public Class TCalculoPreciosLocal
                 ' final price is replaced by the cost-based one each time the slip is loaded.
                 ' Impuesto, Neto, Redondeo, Red and Impuesto_Final values are returned as stored,
                 ' not recomputed from the new bruto.
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final1"))
                 q.Selected(New TField("A", "Detalle_Margen_Final1"))
                 ' The cost this level's price was computed from, kept beside the level as
                 ' _Original.
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original1"))
                 q.Selected(New TField("A", "Detalle_Margen2"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto2"))
                 q.Selected(New TField("A", "Detalle_Impuesto2"))
                 q.Selected(New TField("A", "Detalle_Precio_Neto2"))
                 q.Selected(New TField("A", "Detalle_Redondeo2"))
                 q.Selected(New TField("A", "Detalle_Precio_Red2"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final2"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final2"))
                 q.Selected(New TField("A", "Detalle_Margen_Final2"))
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original2"))
                 q.Selected(New TField("A", "Detalle_Margen3"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto3"))
                 q.Selected(New TField("A", "Detalle_Impuesto3"))
                 q.Selected(New TField("A", "Detalle_Precio_Neto3"))
                 q.Selected(New TField("A", "Detalle_Redondeo3"))
                 q.Selected(New TField("A", "Detalle_Precio_Red3"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final3"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final3"))
                 q.Selected(New TField("A", "Detalle_Margen_Final3"))
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original3"))
                 q.Selected(New TField("A", "Detalle_Margen4"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto4"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto4"))
@@ -605,41 +605,41 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo4"))
                 q.Selected(New TField("A", "Detalle_Precio_Red4"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final4"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final4"))
                 q.Selected(New TField("A", "Detalle_Margen_Final4"))
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original4"))
                 q.Selected(New TField("A", "Detalle_Margen5"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto5"))
                 q.Selected(New TField("A", "Detalle_Impuesto5"))
                 q.Selected(New TField("A", "Detalle_Precio_Neto5"))
                 q.Selected(New TField("A", "Detalle_Redondeo5"))
                 q.Selected(New TField("A", "Detalle_Precio_Red5"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final5"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final5"))
                 q.Selected(New TField("A", "Detalle_Margen_Final5"))
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original5"))
                 q.Selected(New TField("A", "Detalle_Margen6"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto6"))
                 q.Selected(New TField("A", "Detalle_Impuesto6"))
                 q.Selected(New TField("A", "Detalle_Precio_Neto6"))
                 q.Selected(New TField("A", "Detalle_Redondeo6"))
                 q.Selected(New TField("A", "Detalle_Precio_Red6"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final6"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Ultimo_Costo"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final6"))
                 q.Selected(New TField("A", "Detalle_Margen_Final6"))
                 q.Selected(New TField("C", "AxS_Ultimo_Costo", "Detalle_Precio_Bruto_Original6"))
@@ -683,7 +683,7 @@ Public Class TCalculoPreciosLocal
                 q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 q.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
                 q.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_id))
-                q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Desigual, New TValue(0))
+                q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 q.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
                 q.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
@@ -706,9 +706,9 @@ Public Class TCalculoPreciosLocal
 
                 ' Same formula on current cost: AxS_Costo_Actual 80 with margin 25 gives 80 × 1.25
                 ' = 100.
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto1"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto1"))
@@ -716,9 +716,9 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo1"))
                 q.Selected(New TField("A", "Detalle_Precio_Red1"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final1"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final1"))
                 q.Selected(New TField("A", "Detalle_Margen_Final1"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original1"))
@@ -726,16 +726,16 @@ Public Class TCalculoPreciosLocal
                 ' The Detalle_Precio_AC columns exist only in this current-cost branch. The
                 ' Detalle table therefore has a different set of columns depending on
                 ' Forma_Precio_Ult_Costo, and code reading AC1 to AC6 sees them only in this case.
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen1"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC1"))
 
                 q.Selected(New TField("A", "Detalle_Margen2"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto2"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto2"))
@@ -743,23 +743,23 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo2"))
                 q.Selected(New TField("A", "Detalle_Precio_Red2"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final2"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final2"))
                 q.Selected(New TField("A", "Detalle_Margen_Final2"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original2"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen2"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC2"))
 
                 q.Selected(New TField("A", "Detalle_Margen3"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto3"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto3"))
@@ -767,23 +767,23 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo3"))
                 q.Selected(New TField("A", "Detalle_Precio_Red3"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final3"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final3"))
                 q.Selected(New TField("A", "Detalle_Margen_Final3"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original3"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen3"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC3"))
 
                 q.Selected(New TField("A", "Detalle_Margen4"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto4"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto4"))
@@ -791,23 +791,23 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo4"))
                 q.Selected(New TField("A", "Detalle_Precio_Red4"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final4"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final4"))
                 q.Selected(New TField("A", "Detalle_Margen_Final4"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original4"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen4"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC4"))
 
                 q.Selected(New TField("A", "Detalle_Margen5"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto5"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto5"))
@@ -815,23 +815,23 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo5"))
                 q.Selected(New TField("A", "Detalle_Precio_Red5"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final5"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final5"))
                 q.Selected(New TField("A", "Detalle_Margen_Final5"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original5"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen5"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC5"))
 
                 q.Selected(New TField("A", "Detalle_Margen6"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Bruto6"))
 
                 q.Selected(New TField("A", "Detalle_Impuesto6"))
@@ -839,16 +839,16 @@ Public Class TCalculoPreciosLocal
                 q.Selected(New TField("A", "Detalle_Redondeo6"))
                 q.Selected(New TField("A", "Detalle_Precio_Red6"))
                 q.Selected(New TField("A", "Detalle_Impuesto_Final6"))
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_Final6"))
                 q.Selected(New TField("A", "Detalle_Margen_Final6"))
                 q.Selected(New TField("C", "AxS_Costo_Actual", "Detalle_Precio_Bruto_Original6"))
 
-                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Producto,
+                q.Selected(New TExpOperation(New TField("C", "AxS_Costo_Actual"), OperacionExp.Mult,
                                             New TExpOperation(New TValue(1), OperacionExp.Suma,
-                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Division, New TValue(100))),
+                                            New TExpOperation(New TField("A", "Detalle_Margen6"), OperacionExp.Div, New TValue(100))),
                                             "Detalle_Precio_AC6"))
 
                 q.Selected(New TField("A", "Detalle_Costo_Unitario"))
@@ -887,7 +887,7 @@ Public Class TCalculoPreciosLocal
                 q.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 q.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
                 q.Where(New TField("A", "Boleta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Boleta_id))
-                q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Desigual, New TValue(0))
+                q.Where(New TField("A", "Detalle_id"), OperadoresFiltros.Diferente, New TValue(0))
 
                 q.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
                 q.Where(New TField("B", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
@@ -937,10 +937,10 @@ Public Class TCalculoPreciosLocal
             Dim SP As New TStoreProcedure(Me._Transaccion.Conexion)
             SP.SpName = "Inv_Calculo_Precios_Local_Aplicar"
 
-            SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Boleta_id), TTipoParamSP.Entrada)
-            SP.Param(New TValue(pUsuario_id), TTipoParamSP.Entrada)
+            SP.Param(New TValue(_Cols.Emp_id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Suc_id), TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Boleta_id), TTipoParamSP.Input)
+            SP.Param(New TValue(pUsuario_id), TTipoParamSP.Input)
 
             If Not SP.Execute Then
                 MENSAJES.Metodos.Save_Msg(Me, SP.MSG_Error, "Aplicar_Calculo_Precios")

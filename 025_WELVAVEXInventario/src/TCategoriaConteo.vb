@@ -634,8 +634,8 @@ Public Class TCategoriaConteo
                 .Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TField("B", "Bodega_id"))
 
 
-                .Where(New TField("A", "Categoria_Conteo_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pFechaDesde))
-                .Where(New TField("A", "Categoria_Conteo_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pFechaHasta))
+                .Where(New TField("A", "Categoria_Conteo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+                .Where(New TField("A", "Categoria_Conteo_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
 
                 .OrdenBy("B", "Bodega_Nombre", TipoOrden.Ascendente)
                 .OrdenBy("A", "Categoria_Conteo_id", TipoOrden.Ascendente)

@@ -356,13 +356,13 @@ Public Class TCola_Picking_Impresor : Inherits TManagerTable
                             ' Parameters are positional and must follow the procedure's order:
                             ' company, branch, Caja_id, Pedido_Id, printer, TipoDoc, origin. The
                             ' distribution center is not passed.
-                            xProc.Param(New TValue(pEmp_id), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(PSuc_id), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(xRow("Caja_id")), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(xRow("Pedido_Id")), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(pImpresor_id), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(xRow("Cola_TipoDoc")), TTipoParamSP.Entrada)
-                            xProc.Param(New TValue(xRow("Cola_Origen")), TTipoParamSP.Entrada)
+                            xProc.Param(New TValue(pEmp_id), TTipoParamSP.Input)
+                            xProc.Param(New TValue(PSuc_id), TTipoParamSP.Input)
+                            xProc.Param(New TValue(xRow("Caja_id")), TTipoParamSP.Input)
+                            xProc.Param(New TValue(xRow("Pedido_Id")), TTipoParamSP.Input)
+                            xProc.Param(New TValue(pImpresor_id), TTipoParamSP.Input)
+                            xProc.Param(New TValue(xRow("Cola_TipoDoc")), TTipoParamSP.Input)
+                            xProc.Param(New TValue(xRow("Cola_Origen")), TTipoParamSP.Input)
 
                             ' A failed call only logs and skips this order. The loop goes on and
                             ' the method still returns True, with _MsgError holding the last

@@ -189,20 +189,20 @@ Partial Public Class TCompraDirigida
 
             ' Per-tax amount computed in the query as (cost − discount) / 100 × tax
             ' percentage. Example: (200 − 20) / 100 × 13 = 23.4.
-            Dim Det_Impuesto As New TExpOperation(New TValue((_Det.Costo_Bruto - m_descuen) / 100), OperacionExp.Multiplied, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
+            Dim Det_Impuesto As New TExpOperation(New TValue((_Det.Costo_Bruto - m_descuen) / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
 
 
             ' Key columns are zero placeholders cast to string. At scan time only Articulo_Id
             ' carries a real value.
-            _tabla.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.sString, "Emp_Id"))
-            _tabla.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.sString, "Suc_Id"))
-            _tabla.Selected(New TCast(New TValue(0, "CDirigida_Id"), TypeField.sString, "CDirigida_Id"))
+            _tabla.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Varchar, "Emp_Id"))
+            _tabla.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Varchar, "Suc_Id"))
+            _tabla.Selected(New TCast(New TValue(0, "CDirigida_Id"), TypeField.Varchar, "CDirigida_Id"))
             _tabla.Selected(New TValue(_Det.Art_id, "Articulo_Id"))
-            _tabla.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.sString, "Detalle_Id"))
+            _tabla.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Varchar, "Detalle_Id"))
             _tabla.Selected(New TIsNull(New TField("B", "Impuesto_Id", "Id"), New TValue(0), "Id"))
-            _tabla.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField.sCurrency, "Detalle_CostoConDesc"))
+            _tabla.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField.Money, "Detalle_CostoConDesc"))
             _tabla.Selected(New TIsNull(New TField("B", "Impuesto_Porcentaje", "Detalle_Impuesto_Porc"), New TValue(0), "Detalle_Impuesto_Porc"))
-            _tabla.Selected(New TCast(Det_Impuesto, TypeField.sCurrency, "Detalle_Impuesto_Monto"))
+            _tabla.Selected(New TCast(Det_Impuesto, TypeField.Money, "Detalle_Impuesto_Monto"))
 
             ' Listing both tables and matching them in the WHERE clause acts as an inner join.
             ' Only taxes with a non-zero id that are set up for this branch and flagged to
@@ -210,13 +210,13 @@ Partial Public Class TCompraDirigida
             _tabla.From(New TFrom("Impuesto_Articulo", "A", True))
             _tabla.From(New TFrom("Impuesto_Sucursal", "B", True))
 
-            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Det.Emp_id))
-            _tabla.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.opDistinto, New TValue(0))
-            _tabla.Where(New TField("A", "Articulo_id"), OperadoresFiltros.opIgual, New TValue(_Det.Art_id))
-            _tabla.Where(New TField("B", "Emp_id"), OperadoresFiltros.opIgual, New TField("A", "Emp_id"))
-            _tabla.Where(New TField("B", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Det.Suc_id))
-            _tabla.Where(New TField("B", "Impuesto_id"), OperadoresFiltros.opIgual, New TField("A", "Impuesto_id"))
-            _tabla.Where(New TField("B", "Impuesto_Aplica_Compra"), OperadoresFiltros.opIgual, New TValue(1))
+            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Det.Emp_id))
+            _tabla.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            _tabla.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(_Det.Art_id))
+            _tabla.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            _tabla.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Det.Suc_id))
+            _tabla.Where(New TField("B", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
+            _tabla.Where(New TField("B", "Impuesto_Aplica_Compra"), OperadoresFiltros.Igual, New TValue(1))
 
             If _tabla.Open Then
                 ' Unlike bonuses and discounts, Impuestos is always reset. With no matching
@@ -287,11 +287,11 @@ Partial Public Class TCompraDirigida
             _tabla.From(New TFrom("Inv_Compra_Dirigida_Encabezado", "A", True))
             _tabla.From(New TFrom("Proveedor", "B", True))
 
-            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _tabla.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            _tabla.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CDirigida_Id))
-            _tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            _tabla.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIgual, New TField("A", "Prov_Id"))
+            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _tabla.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _tabla.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
+            _tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _tabla.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
             If _tabla.Open Then
                 If _tabla.RowCount > 0 Then
                     _Eof = False
@@ -369,20 +369,20 @@ Partial Public Class TCompraDirigida
             _tabla.From(New TFrom("Inv_Compra_Dirigida_Detalle", "A", True))
             _tabla.From(New TFrom("Articulo_X_Proveedor_Agencia", "C", True))
 
-            _tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            _tabla.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("B", "Articulo_Id"))
+            _tabla.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _tabla.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            _tabla.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            _tabla.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CDirigida_Id))
-            _tabla.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            _tabla.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("A", "Articulo_Id"))
+            _tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _tabla.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _tabla.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
+            _tabla.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            _tabla.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' The agency and supplier come from the saved header, not from _Det.
-            _tabla.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.opIgual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
-            _tabla.Where(New TField("C", "Prov_Id"), OperadoresFiltros.opIgual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
+            _tabla.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
+            _tabla.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
 
             ' Lines come back in ascending Detalle_Id order.
-            _tabla.OrdenBy("A", "Detalle_Id", TipoOrden.Ascendent)
+            _tabla.OrdenBy("A", "Detalle_Id", TipoOrden.Ascendente)
 
             If _tabla.Open Then
                 _tabla.Data.TableName = "Detalle"

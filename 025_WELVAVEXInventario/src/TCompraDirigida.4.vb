@@ -47,14 +47,14 @@ Partial Public Class TCompraDirigida
             Q1.From(New TFrom("Articulo", "B", True))
             ' This is an inner join on company and article, so a line whose article has no row in
             ' Articulo for the same company is left out.
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("B", "Articulo_Id"))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' Only lines for this one article within the purchase are returned, not the whole
             ' purchase.
-            Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(Param.Articulo))
+            Q1.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
 
             If Q1.Open Then
                 ' _Eof is set before Clear and reload. A query that runs but finds nothing still
@@ -88,9 +88,9 @@ Partial Public Class TCompraDirigida
             Q1.Selected(New TField("A", "CDirigida_Descuento"))
             Q1.Selected(New TField("A", "CDirigida_Impuesto"))
             Q1.From(New TFrom("Inv_Compra_Dirigida_Encabezado", "A", True))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             If Q1.Open Then
                 _Eof = (Q1.RowCount <= 0)
@@ -123,9 +123,9 @@ Partial Public Class TCompraDirigida
             ' clock.
             Q1.SetValue("CDirigida_Fecha_Aplica", New TValue(Now))
             Q1.SetValue("CDirigida_Usuario_Aplica", New TValue(Param.Usuario))
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             ' Both branches write the same header update. Aplicar only decides whether a local
             ' order is also created from the purchase.
@@ -181,9 +181,9 @@ Partial Public Class TCompraDirigida
             ' The user is taken from the row's current CDirigida_Usuario_Aplica value, so the
             ' caller must set it in the row before calling.
             Q1.SetValue("CDirigida_Usuario_Aplica", New TValue(R1("CDirigida_Usuario_Aplica")))
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(R1("Emp_Id")))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(R1("Suc_Id")))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(R1("CDirigida_Id")))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(R1("Emp_Id")))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(R1("Suc_Id")))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(R1("CDirigida_Id")))
 
             If (CrearOrden) Then
                 If Q1.Execute Then
@@ -229,9 +229,9 @@ Partial Public Class TCompraDirigida
             Q1.SetValue("CDirigida_Estado", New TValue("AN"))
             Q1.SetValue("CDirigida_Fecha_Anula", New TValue(Now))
             Q1.SetValue("CDirigida_Usuario_Anula", New TValue(Param.Usuario))
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             If Q1.Execute Then
                 Return True
@@ -279,10 +279,10 @@ Partial Public Class TCompraDirigida
             Q1.Selected(New TField("A", "CDirigida_Fecha_Entrada_Estimada"))
             Q1.From(New TFrom("Inv_Compra_Dirigida_Encabezado", "A", True))
             Q1.From(New TFrom("Proveedor", "B", True))
-            Q1.Where(New TField("A", "Prov_Id"), OperadoresFiltros._Igual, New TField("B", "Prov_Id"))
-            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(Param.Empresa))
-            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(Param.Sucursal))
-            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros._Igual, New TValue(Param.Id))
+            Q1.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TField("B", "Prov_Id"))
+            Q1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Q1.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Q1.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
             If Q1.Open Then
                 _Eof = (Q1.RowCount <= 0)
@@ -313,9 +313,9 @@ Partial Public Class TCompraDirigida
             Dim Q1 As New TDelete(_Transaccion.Conexion)
 
             Q1.Table = "Inv_Compra_Dirigida_Detalle"
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CDirigida_Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
 
             If Q1.Execute Then
                 Return True
@@ -342,9 +342,9 @@ Partial Public Class TCompraDirigida
             Dim Q1 As New TDelete(_Transaccion.Conexion)
 
             Q1.Table = "Inv_Compra_Dirigida_Detalle_Desc"
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CDirigida_Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
 
             If Q1.Execute Then
                 Return True
@@ -368,9 +368,9 @@ Partial Public Class TCompraDirigida
             Dim Q1 As New TDelete(_Transaccion.Conexion)
 
             Q1.Table = "Inv_Compra_Dirigida_Detalle_Imp"
-            Q1.Where(New TField("Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Q1.Where(New TField("Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros._Igual, New TValue(_Cols.CDirigida_Id))
+            Q1.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Q1.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Q1.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
 
             If Q1.Execute Then
                 Return True

@@ -316,7 +316,7 @@ Partial Public Class TCompraDirigida
                 _Query_Con_Fecha.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Row("Articulo_Id")))
                 ' This branch takes date-bound discounts, and only those whose start date is on or
                 ' before the current moment.
-                _Query_Con_Fecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenorIgual, New TValue(Now))
+                _Query_Con_Fecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
                 _Query_Con_Fecha.Where(New TField("A", "Detalle_Fecha_Inicial"), OperadoresFiltros.Menor, New TValue(DateAdd(DateInterval.Day, 1, Now)))
 
                 _Union.AddSql(_Query_Sin_Fecha)

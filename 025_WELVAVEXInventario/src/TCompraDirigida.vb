@@ -102,9 +102,9 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
                         ' exactly the loaded order is removed.
                         Dim Sql As New TDelete(_Transaccion.Conexion)
                         Sql.Table = "Inv_Compra_Dirigida_Encabezado"
-                        Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.Emp_Id))
-                        Sql.Where(New TField("Suc_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.Suc_Id))
-                        Sql.Where(New TField("CDirigida_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.CDirigida_Id))
+                        Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                        Sql.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                        Sql.Where(New TField("CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
                         If Sql.Execute Then
                             _Transaccion.Commit()
                             Return True
@@ -163,9 +163,9 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
             sql.Selected(New TField("A", "CDirigida_Usuario_Anula"))
             sql.Selected(New TField("A", "CDirigida_Fecha_Entrada_Estimada"))
             sql.From(New TFrom("Inv_Compra_Dirigida_Encabezado", "A", True))
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.Emp_Id))
-            sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.Suc_Id))
-            sql.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Operador_Igual, New TValue(_Cols.CDirigida_Id))
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            sql.Where(New TField("A", "CDirigida_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CDirigida_Id))
             If sql.Open Then
                 ' With no match, _Eof is set, the message is "No hay datos" and Col is reset. A
                 ' caller therefore sees empty fields rather than the previous order.
@@ -211,14 +211,14 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
 
             ' The creator, applier and canceller are joined with left joins, and the supplier with
             ' an inner join.
-            Dim tj As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "B", True)
-            tj.Where(New TField("A", "CDirigida_Usuario_Crea"), OperadoresFiltros.Operador_Igual, New TField("B", "Usuario_Id"))
-            Dim tj1 As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "C", True)
-            tj1.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "CDirigida_Usuario_Aplica"))
-            Dim tj2 As New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "D", True)
-            tj2.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "CDirigida_Usuario_Anula"))
-            Dim tj3 As New TJoin(TTipoJoin.Inner_join, "Proveedor", "E", True)
-            tj3.Where(New TField("E", "Prov_Id"), OperadoresFiltros.Operador_Igual, New TField("A", "Prov_Id"))
+            Dim tj As New TJoin(TTipoJoin.Left, "Seg_Usuario", "B", True)
+            tj.Where(New TField("A", "CDirigida_Usuario_Crea"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
+            Dim tj1 As New TJoin(TTipoJoin.Left, "Seg_Usuario", "C", True)
+            tj1.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "CDirigida_Usuario_Aplica"))
+            Dim tj2 As New TJoin(TTipoJoin.Left, "Seg_Usuario", "D", True)
+            tj2.Where(New TField("D", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "CDirigida_Usuario_Anula"))
+            Dim tj3 As New TJoin(TTipoJoin.Inner, "Proveedor", "E", True)
+            tj3.Where(New TField("E", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
             Dim sql As New TQuery(_Transaccion.Conexion)
             sql.Selected(New TField("A", "CDirigida_Id"))
@@ -235,15 +235,15 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
             sql.From(tj1)
             sql.From(tj2)
             sql.From(tj3)
-            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Operador_Igual, New TValue(Param.Empresa))
-            sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Operador_Igual, New TValue(Param.Sucursal))
+            sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            sql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' This repeats the supplier join condition as a filter.
-            sql.Where(New TField("A", "Prov_id"), OperadoresFiltros.Operador_Igual, New TField("E", "Prov_id"))
+            sql.Where(New TField("A", "Prov_id"), OperadoresFiltros.Igual, New TField("E", "Prov_id"))
             ' The supplier and agency filters apply only when both are nonzero. If either is 0,
             ' orders from every supplier are listed.
             If Param.Proveedor <> 0 And Param.Agencia <> 0 Then
-                sql.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Operador_Igual, New TValue(Param.Proveedor))
-                sql.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Operador_Igual, New TValue(Param.Agencia))
+                sql.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
+                sql.Where(New TField("A", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
             End If
 
 
@@ -252,31 +252,31 @@ Partial Public Class TCompraDirigida : Inherits TManagerTable
             ' date. Any other status adds no date condition.
             If Param.Filtrar_x_Fecha Then
                 If Param.Filtro = "CD" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ElseIf Param.Estado <> String.Empty And Param.Estado = "AP" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Aplica"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Aplica"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Aplica"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Aplica"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ElseIf Param.Estado <> String.Empty And Param.Estado = "GU" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ElseIf Param.Estado <> String.Empty And Param.Estado = "AN" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Anula"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Anula"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Anula"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Anula"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ElseIf Param.Estado <> String.Empty And Param.Estado = "RE" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ElseIf Param.Estado <> String.Empty And Param.Estado = "TO" Then
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.Operador_Menor_Igual_Que, New TValue(Param.FechaHasta))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    sql.Where(New TField("A", "CDirigida_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 End If
             End If
             ' An empty status or "TO" means all four known statuses. The quotes between the codes
             ' are part of the value, so the set stands for GU, AP, AN and RE.
             If Param.Estado <> String.Empty And Param.Estado <> "TO" Then
-                sql.Where(New TField("A", "CDirigida_Estado"), OperadoresFiltros.Operador_Igual, New TValue(Param.Estado))
+                sql.Where(New TField("A", "CDirigida_Estado"), OperadoresFiltros.Igual, New TValue(Param.Estado))
             Else
-                sql.Where(New TField("A", "CDirigida_Estado"), OperadoresFiltros.Operador_In, New TConjuntoString("GU','AP','AN','RE"))
+                sql.Where(New TField("A", "CDirigida_Estado"), OperadoresFiltros.En, New TConjuntoString("GU','AP','AN','RE"))
             End If
             If sql.Open() Then
                 ' Col is reset after listing, so it does not describe any listed row.

@@ -194,9 +194,9 @@ Public Class TConteoEntrada
                 .Selected(New TField("A", "Conteo_Documento"))
                 .Selected(New TField("A", "Conteo_Tipo"))
                 .Selected(New TField("A", "Conteo_id"))
-                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.Formato_Dos, "Conteo_Fecha"))
+                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.ddMMYYYY, "Conteo_Fecha"))
                 .Selected(New TField("A", "Conteo_Estado"))
-                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha_Aplica"), FormatoFechas.Formato_Dos, "Conteo_Fecha_Aplica"))
+                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha_Aplica"), FormatoFechas.ddMMYYYY, "Conteo_Fecha_Aplica"))
                 .Selected(New TField("A", "Conteo_Usuario_Crea"))
                 .Selected(New TIsNull(New TField("U", "Usuario_Nombre"), New TValue(""), "Nombre_Usuario_Crea"))
 
@@ -504,7 +504,7 @@ Public Class TConteoEntrada
                 .Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, _Cols.Conteo_id)
                 .Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, _Cols.Conteo_Tipo)
                 .Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, pArticulo_Id)
-                .Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Distinto, "BO")
+                .Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Diferente, "BO")
 
                 If .Open Then
                     ' _Eof is set to False even when the query returns no rows.
@@ -698,7 +698,7 @@ Public Class TConteoEntrada
                 .Where(New TField("A", "Conteo_Documento"), OperadoresFiltros.Igual, _Cols.Conteo_Documento)
                 .Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, _Cols.Conteo_id)
                 .Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, _Cols.Conteo_Tipo)
-                .Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Distinto, "BO")
+                .Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Diferente, "BO")
 
                 If .Open Then
                     _Eof = False
@@ -828,8 +828,8 @@ Public Class TConteoEntrada
                 .From(_JoinImagen)
 
                 .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, pEmpresa)
-                .WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.Contiene, New TConjunto(pArticulo))
-                .WhereOR(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TConjunto(pArticulo))
+                .WhereOR(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto(pArticulo))
+                .WhereOR(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(pArticulo))
                 ' Articles with Articulo_Servicio_Externo other than 0 are left out of the search.
                 .Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(0))
 
@@ -1006,9 +1006,9 @@ Public Class TConteoEntrada
                 .Selected(New TField("A", "Conteo_Documento"))
                 .Selected(New TField("A", "Conteo_Tipo"))
                 .Selected(New TField("A", "Conteo_id"))
-                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.Formato_Dos, "Conteo_Fecha"))
+                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.ddMMYYYY, "Conteo_Fecha"))
                 .Selected(New TField("A", "Conteo_Estado"))
-                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha_Aplica"), FormatoFechas.Formato_Dos, "Conteo_Fecha_Aplica"))
+                .Selected(New TDateTOString(New TField("A", "Conteo_Fecha_Aplica"), FormatoFechas.ddMMYYYY, "Conteo_Fecha_Aplica"))
                 .Selected(New TField("A", "Conteo_Usuario_Crea"))
                 .Selected(New TIsNull(New TField("U", "Usuario_Nombre"), New TValue(""), "Nombre_Usuario_Crea"))
 
@@ -1357,7 +1357,7 @@ Public Class TConteoEntrada
                 .Where(New TField("Conteo_Tipo"), OperadoresFiltros.Igual, _Cols.Conteo_Tipo)
                 .Where(New TField("Conteo_id"), OperadoresFiltros.Igual, _Cols.Conteo_id)
                 ' Lines marked "BO" keep that state when the count is applied.
-                .Where(New TField("Detalle_Estado"), OperadoresFiltros.Distinto, "BO")
+                .Where(New TField("Detalle_Estado"), OperadoresFiltros.Diferente, "BO")
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -1772,10 +1772,10 @@ Public Class TConteoEntrada
             .Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
             ' Lines are ordered by warehouse position A1, A2, A3 and then by article name.
-            .OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Asc)
-            .OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Asc)
-            .OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.Asc)
-            .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Asc)
+            .OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Ascendente)
 
 
             If .Open Then

@@ -30,8 +30,8 @@ Partial Public Class TConteoProducto
 
             Qy.Where(New AccesoDatos.TField("A", "Bodega_id"), AccesoDatos.OperadoresFiltros.igual, New AccesoDatos.TField("B", "Bodega_id"))
             ' Both date bounds are inclusive.
-            Qy.Where(New AccesoDatos.TField("A", "Conteo_Fecha"), AccesoDatos.OperadoresFiltros.mayorigual, New AccesoDatos.TValue(pFechaDesde))
-            Qy.Where(New AccesoDatos.TField("A", "Conteo_Fecha"), AccesoDatos.OperadoresFiltros.menorigual, New AccesoDatos.TValue(pFechaHasta))
+            Qy.Where(New AccesoDatos.TField("A", "Conteo_Fecha"), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(pFechaDesde))
+            Qy.Where(New AccesoDatos.TField("A", "Conteo_Fecha"), AccesoDatos.OperadoresFiltros.MenorOIgual, New AccesoDatos.TValue(pFechaHasta))
 
             ' The comparison ignores case, and any type other than "BOLETAJE" selects type 0.
             If pTipo.ToUpper = "BOLETAJE" Then

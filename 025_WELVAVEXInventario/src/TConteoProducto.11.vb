@@ -20,12 +20,12 @@ Partial Public Class TConteoProducto
         Dim sql_Query As TQuery
 
         ' The inner join keeps only items registered at branch pSuc_Id.
-        Dim TJoin_Existe_Sucursal As New TJoin(TTipoJoin.Join, "Articulo_x_Sucursal", "B", True)
+        Dim TJoin_Existe_Sucursal As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
         TJoin_Existe_Sucursal.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         TJoin_Existe_Sucursal.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
         TJoin_Existe_Sucursal.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-        Dim TJoin_Articulos_En_Bodega As New TJoin(TTipoJoin.Join, "Articulo_X_Bodega", "AB", True)
+        Dim TJoin_Articulos_En_Bodega As New TJoin(TTipoJoin.Inner, "Articulo_X_Bodega", "AB", True)
         With TJoin_Articulos_En_Bodega
             .Where(New TField("AB", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("AB", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -157,8 +157,8 @@ Partial Public Class TConteoProducto
         ' Both ends are inclusive, so 0 to 10 keeps stock of 0 and 10. When pValida_Existencia is
         ' False, both limits are ignored.
         If pValida_Existencia Then
-            sql_Query.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(pExistencia_desde))
-            sql_Query.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(pExistencia_hasta))
+            sql_Query.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(pExistencia_desde))
+            sql_Query.Where(New TField("AB", "AxB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(pExistencia_hasta))
         End If
 
         ' The supplier table is joined only when a supplier is chosen, so items without a supplier

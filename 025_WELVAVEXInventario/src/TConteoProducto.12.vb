@@ -154,7 +154,7 @@ Partial Public Class TConteoProducto
                     .Where(New TField("C", "Suc_id"), OperadoresFiltros.igual, New TField("A", "Suc_id"))
                     .Where(New TField("C", "Bodega_id"), OperadoresFiltros.igual, New TField("A", "Bodega_id"))
                     .Where(New TField("C", "Articulo_id"), OperadoresFiltros.igual, New TField("B", "Articulo_id"))
-                    .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.ASC)
+                    .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Ascendente)
 
                     If .Open Then
                         ' An empty result still returns True. Callers must check _Eof to tell that
@@ -225,7 +225,7 @@ Partial Public Class TConteoProducto
                     .Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.igual, New TValue("GU"))
                     ' Only items whose final stock differs from the counted stock are kept. For
                     ' example, final 10 and counted 8 is listed, while 10 and 10 is not.
-                    .Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.distinto, New TField("A", "Detalle_Existencia_Conteo"))
+                    .Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Conteo"))
                     .Where(New TField("C", "Emp_id"), OperadoresFiltros.igual, New TField("A", "Emp_id"))
                     .Where(New TField("C", "Suc_id"), OperadoresFiltros.igual, New TField("A", "Suc_id"))
                     .Where(New TField("C", "Bodega_id"), OperadoresFiltros.igual, New TField("A", "Bodega_id"))
@@ -233,10 +233,10 @@ Partial Public Class TConteoProducto
 
                     ' Rows are ordered by shelf position A1, then A2, then A3, with the item name
                     ' breaking ties. The general sheet orders by name only.
-                    .OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.ASC)
-                    .OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.ASC)
-                    .OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.ASC)
-                    .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.ASC)
+                    .OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Ascendente)
+                    .OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Ascendente)
+                    .OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.Ascendente)
+                    .OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Ascendente)
 
 
                     If .Open Then

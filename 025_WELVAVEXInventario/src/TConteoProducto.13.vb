@@ -57,25 +57,25 @@ Partial Public Class TConteoProducto
                 miComando.From(New TFrom("Articulo_Info", "B", True))
                 miComando.From(New TFrom("INV_Conteo_Detalle", "A", True))
                 miComando.From(New TFrom("Articulo_X_Bodega", "C", True))
-                miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Emp_id))
+                miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 ' The company filter is applied to B, and A is tied to B's company.
-                miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Emp_id"))
-                miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Suc_id))
-                miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Bodega_id))
-                miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Tipo))
-                miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Conteo_id))
-                miComando.Where(New TField("A", "Articulo_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Articulo_id"))
-                miComando.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.fiscomohasta, New TValue("GU"))
+                miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+                miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+                miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+                miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+                miComando.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+                miComando.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("GU"))
                 ' Only lines whose initial stock equals their final stock are kept. This compares
                 ' the final values just refreshed by Actualizar_ExistenciaFinal.
-                miComando.Where(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.fiscomohasta, New TField("A", "Detalle_Existencia_Final"))
+                miComando.Where(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.Igual, New TField("A", "Detalle_Existencia_Final"))
 
                 ' Articulo_X_Bodega is joined by equality on all four keys. Articles with no row
                 ' for this warehouse are left out of the report.
-                miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Emp_id"))
-                miComando.Where(New TField("C", "Suc_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Suc_id"))
-                miComando.Where(New TField("C", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Bodega_id"))
-                miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Articulo_id"))
+                miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                miComando.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
+                miComando.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
+                miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' Rows are sorted by the three position columns, then by name, so rows that share
                 ' a position come out alphabetical.
@@ -140,28 +140,28 @@ Partial Public Class TConteoProducto
             miComando.From(New TFrom("INV_SubConteo_Detalle", "B", True))
             miComando.From(New TFrom("Articulo_Info", "C", True))
             miComando.From(New TFrom("Seg_Usuario", "D", True))
-            miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Emp_id))
-            miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Suc_id))
-            miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Bodega_id))
-            miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Tipo))
-            miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Conteo_id))
+            miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+            miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+            miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+            miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
 
-            miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Emp_id"))
-            miComando.Where(New TField("B", "Suc_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Suc_id"))
-            miComando.Where(New TField("B", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Bodega_id"))
+            miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            miComando.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
+            miComando.Where(New TField("B", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
             ' Detail rows must match the header on Conteo_Tipo and SubConteo_id as well as the
             ' company, branch, warehouse and count.
-            miComando.Where(New TField("B", "Conteo_Tipo"), OperadoresFiltros.fiscomohasta, New TField("A", "Conteo_Tipo"))
-            miComando.Where(New TField("B", "Conteo_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Conteo_id"))
-            miComando.Where(New TField("B", "SubConteo_id"), OperadoresFiltros.fiscomohasta, New TField("A", "SubConteo_id"))
+            miComando.Where(New TField("B", "Conteo_Tipo"), OperadoresFiltros.Igual, New TField("A", "Conteo_Tipo"))
+            miComando.Where(New TField("B", "Conteo_id"), OperadoresFiltros.Igual, New TField("A", "Conteo_id"))
+            miComando.Where(New TField("B", "SubConteo_id"), OperadoresFiltros.Igual, New TField("A", "SubConteo_id"))
             ' Sub-count lines with a zero count are excluded.
-            miComando.Where(New TField("B", "Detalle_Conteo"), OperadoresFiltros.fisdiferente, New TValue(0))
+            miComando.Where(New TField("B", "Detalle_Conteo"), OperadoresFiltros.Diferente, New TValue(0))
 
-            miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Emp_id"))
-            miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Articulo_id"))
+            miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
             ' Sub-counts whose SubConteo_Usuario has no row in Seg_Usuario drop out of the result.
-            miComando.Where(New TField("D", "Usuario_id"), OperadoresFiltros.fiscomohasta, New TField("A", "SubConteo_Usuario"))
+            miComando.Where(New TField("D", "Usuario_id"), OperadoresFiltros.Igual, New TField("A", "SubConteo_Usuario"))
 
             miComando.OrdenBy(New TField("C", "Articulo_Nombre"), TipoOrden.Ascendente)
 
@@ -220,25 +220,25 @@ Partial Public Class TConteoProducto
                 miComando.From(New TFrom("Articulo_Info", "B", True))
                 miComando.From(New TFrom("INV_Conteo_Detalle", "A", True))
                 miComando.From(New TFrom("Articulo_X_Bodega", "C", True))
-                miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Emp_id))
-                miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Emp_id"))
-                miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Suc_id))
-                miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Bodega_id))
-                miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Tipo))
-                miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.fiscomohasta, New TValue(_Cols.Conteo_id))
-                miComando.Where(New TField("A", "Articulo_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Articulo_id"))
-                miComando.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.fiscomohasta, New TValue("GU"))
+                miComando.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+                miComando.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+                miComando.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
+                miComando.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_id))
+                miComando.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo))
+                miComando.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Conteo_id))
+                miComando.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
+                miComando.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("GU"))
 
                 ' These two comparisons are added with WhereOR rather than Where. For example,
                 ' Inicio 10, Final 12 and Conteo 12 fails the first comparison but meets the
                 ' second.
-                miComando.WhereOR(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.fiscomenorque, New TField("A", "Detalle_Existencia_Conteo"))
-                miComando.WhereOR(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.fiscomenorque, New TField("A", "Detalle_Existencia_Final"))
+                miComando.WhereOR(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Menor, New TField("A", "Detalle_Existencia_Conteo"))
+                miComando.WhereOR(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.Menor, New TField("A", "Detalle_Existencia_Final"))
 
-                miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Emp_id"))
-                miComando.Where(New TField("C", "Suc_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Suc_id"))
-                miComando.Where(New TField("C", "Bodega_id"), OperadoresFiltros.fiscomohasta, New TField("A", "Bodega_id"))
-                miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.fiscomohasta, New TField("B", "Articulo_id"))
+                miComando.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                miComando.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
+                miComando.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
+                miComando.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 miComando.OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Ascendente)
                 miComando.OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Ascendente)

@@ -69,7 +69,7 @@ Partial Public Class TConteoProducto
                 ' Only detail rows in state GU are listed.
                 vSql.Where(New TField("A", "Detalle_Estado"), New TValue("GU"))
 
-                vSql.Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Conteo"))
+                vSql.Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Conteo"))
 
                 vSql.Where(New TField("C", "Emp_id"), New TField("A", "Emp_id"))
                 vSql.Where(New TField("C", "Suc_id"), New TField("A", "Suc_id"))
@@ -179,7 +179,7 @@ Partial Public Class TConteoProducto
 
                 ' This compares the opening stock with the final stock, not with the count, so
                 ' items that were never recounted can appear here.
-                vSql.Where(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Final"))
+                vSql.Where(New TField("A", "Detalle_Existencia_Inicio"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Final"))
 
                 vSql.Where(New TField("C", "Emp_id"), New TField("A", "Emp_id"))
                 vSql.Where(New TField("C", "Suc_id"), New TField("A", "Suc_id"))
@@ -277,7 +277,7 @@ Partial Public Class TConteoProducto
 
                 ' No Detalle_Estado filter is applied here, so detail rows in any state can
                 ' qualify.
-                vSql.Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Distinto, New TField("A", "Detalle_Existencia_Conteo"))
+                vSql.Where(New TField("A", "Detalle_Existencia_Final"), OperadoresFiltros.Diferente, New TField("A", "Detalle_Existencia_Conteo"))
 
                 vSql.Where(New TField("C", "Emp_id"), New TField("A", "Emp_id"))
                 vSql.Where(New TField("C", "Suc_id"), New TField("A", "Suc_id"))
@@ -285,13 +285,13 @@ Partial Public Class TConteoProducto
                 vSql.Where(New TField("C", "Articulo_id"), New TField("B", "Articulo_id"))
 
                 ' Cantidad y Costo Desde - Hasta
-                vSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), OperadoresFiltros.MayorIgual, New TValue(pCantidad_Desde))
-                vSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), OperadoresFiltros.MenorIgual, New TValue(pCantidad_Hasta))
+                vSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), OperadoresFiltros.MayorOIgual, New TValue(pCantidad_Desde))
+                vSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), OperadoresFiltros.MenorOIgual, New TValue(pCantidad_Hasta))
                 ' The cost is computed from the signed quantity difference before the absolute
                 ' value is taken. Surplus and shortage are therefore ranged by magnitude
                 ' alike.
-                vSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("A", "Detalle_Costo_Actual"))), OperadoresFiltros.MayorIgual, New TValue(pCosto_Desde))
-                vSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("A", "Detalle_Costo_Actual"))), OperadoresFiltros.MenorIgual, New TValue(pCosto_Hasta))
+                vSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("A", "Detalle_Costo_Actual"))), OperadoresFiltros.MayorOIgual, New TValue(pCosto_Desde))
+                vSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("A", "Detalle_Costo_Actual"))), OperadoresFiltros.MenorOIgual, New TValue(pCosto_Hasta))
 
                 vSql.OrdenBy(New TField("C", "AxB_Posicion_A1"))
                 vSql.OrdenBy(New TField("C", "AxB_Posicion_A2"))

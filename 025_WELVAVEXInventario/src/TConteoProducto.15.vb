@@ -106,26 +106,26 @@ Partial Public Class TConteoProducto
                 ' Over-counts and under-counts are treated alike. For example, counted 7 against
                 ' final 10 gives |7 - 10| = 3, which is kept when pCantidad_Desde <= 3 <=
                 ' pCantidad_Hasta.
-                wSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), Filtros.Mayor_Igual, New TValue(pCantidad_Desde))
-                wSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), Filtros.Menor_Igual, New TValue(pCantidad_Hasta))
+                wSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), Filtros.MayorOIgual, New TValue(pCantidad_Desde))
+                wSql.Where(New TAbs(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final"))), Filtros.MenorOIgual, New TValue(pCantidad_Hasta))
 
                 ' The valued difference is |(counted - final) × price|. For example, |(7 - 10) ×
                 ' 2.50| = 7.50, and both bounds are inclusive.
                 If wParamEmp.Tipo_Precio_Sucursal = True Then
-                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("AXS", "AxS_Precio" & wParamSuc_REg.Tipo_Precio_Sucursal))), Filtros.Mayor_Igual, New TValue(pCosto_Desde))
-                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("AXS", "AxS_Precio" & wParamSuc_REg.Tipo_Precio_Sucursal))), Filtros.Menor_Igual, New TValue(pCosto_Hasta))
+                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("AXS", "AxS_Precio" & wParamSuc_REg.Tipo_Precio_Sucursal))), Filtros.MayorOIgual, New TValue(pCosto_Desde))
+                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("AXS", "AxS_Precio" & wParamSuc_REg.Tipo_Precio_Sucursal))), Filtros.MenorOIgual, New TValue(pCosto_Hasta))
                 Else
-                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("AXS", "AxS_Precio1"))), Filtros.Mayor_Igual, New TValue(pCosto_Desde))
-                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Multiplicacion, New TField("AXS", "AxS_Precio1"))), Filtros.Menor_Igual, New TValue(pCosto_Hasta))
+                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("AXS", "AxS_Precio1"))), Filtros.MayorOIgual, New TValue(pCosto_Desde))
+                    wSql.Where(New TAbs(New TExpOperation(New TExpOperation(New TField("A", "Detalle_Existencia_Conteo"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Final")), OperacionExp.Mult, New TField("AXS", "AxS_Precio1"))), Filtros.MenorOIgual, New TValue(pCosto_Hasta))
                 End If
 
 
                 ' Sorting by the three position levels follows the shelf layout, and the item name
                 ' breaks ties within one position.
-                wSql.OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Asc)
-                wSql.OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Asc)
-                wSql.OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.Asc)
-                wSql.OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Asc)
+                wSql.OrdenBy(New TField("C", "AxB_Posicion_A1"), TipoOrden.Ascendente)
+                wSql.OrdenBy(New TField("C", "AxB_Posicion_A2"), TipoOrden.Ascendente)
+                wSql.OrdenBy(New TField("C", "AxB_Posicion_A3"), TipoOrden.Ascendente)
+                wSql.OrdenBy(New TField("B", "Articulo_Nombre"), TipoOrden.Ascendente)
 
                 If wSql.Open Then
                     _Eof = (wSql.RowCount <= 0)

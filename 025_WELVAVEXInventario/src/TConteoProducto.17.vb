@@ -153,8 +153,8 @@ Public Partial Class TConteoProducto
 
             ' The stored date is compared in AAAAMMDD form, so its time part takes no part in
             ' the match. Both bounds are inclusive.
-            _Query.Where(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_o_Igual, New TValue(pFechaDesde))
-            _Query.Where(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_o_Igual, New TValue(pFechaHasta))
+            _Query.Where(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+            _Query.Where(New TDateTOString(New TField("A", "Conteo_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
             ' For an Integer, Nothing is 0, so passing 0 lists counts from every warehouse of
             ' the branch.
             If pBodega <> Nothing Then
@@ -170,19 +170,19 @@ Public Partial Class TConteoProducto
             ' 0. A Nothing pTipo fails on ToUpper and ends in the Catch, returning False.
             If pTipo.ToUpper = "BOLETAJE" Then
                 _Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(1))
-                _Query.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Distinto, New TValue(2))
+                _Query.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Diferente, New TValue(2))
             Else
                 If pTipo.ToUpper = "DISTRIBUIDA" Then
                     _Query.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Igual, New TValue(2))
                 Else
                     _Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(0))
-                    _Query.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Distinto, New TValue(2)) 'Por si es un conteo posterior
+                    _Query.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Diferente, New TValue(2)) 'Por si es un conteo posterior
                 End If
             End If
 
             ' Counts on the same date are ordered by id, highest first.
-            _Query.OrdenBy("A", "Conteo_Fecha", TipoOrden.Descending)
-            _Query.OrdenBy("A", "Conteo_id", TipoOrden.Descending)
+            _Query.OrdenBy("A", "Conteo_Fecha", TipoOrden.Descendente)
+            _Query.OrdenBy("A", "Conteo_id", TipoOrden.Descendente)
 
             If _Query.Open Then
                 _Eof = False

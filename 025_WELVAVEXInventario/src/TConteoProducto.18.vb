@@ -21,7 +21,7 @@ Partial Public Class TConteoProducto
             Dim Query As TQuery
             ' This is a left join, so items with no main picture still appear. Their Imagen_Url
             ' comes back as an empty string through the IsNull wrapper.
-            Dim JoinImagenes As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "I", True)
+            Dim JoinImagenes As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "I", True)
             JoinImagenes.Where(New TField("I", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("A", "Emp_Id"))
             JoinImagenes.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.IGUAL, New TField("A", "Articulo_id"))
             JoinImagenes.Where(New TField("I", "Imagen_Principal"), OperadoresFiltros.IGUAL, New TValue(1))
@@ -29,7 +29,7 @@ Partial Public Class TConteoProducto
             ' The position must match company, branch, warehouse and item, so the shelf shown is
             ' the one in the counted warehouse. Items with no position row get empty strings in
             ' PosicionA1 to PosicionA3.
-            Dim JoinPosicion As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "E", True)
+            Dim JoinPosicion As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "E", True)
             JoinPosicion.Where(New TField("E", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("A", "Emp_Id"))
             JoinPosicion.Where(New TField("E", "Suc_Id"), OperadoresFiltros.IGUAL, New TField("A", "Suc_id"))
             JoinPosicion.Where(New TField("E", "Bodega_Id"), OperadoresFiltros.IGUAL, New TField("A", "Bodega_id"))
@@ -160,10 +160,10 @@ Partial Public Class TConteoProducto
             Query.Where(New TField("A", "Conteo_id"), OperadoresFiltros.IGUAL, New TValue(_Cols.Conteo_id))
             Query.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.IGUAL, New TValue(_Cols.Tipo))
 
-            Query.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
-            Query.WhereOR(New TField("B", "Articulo_Id"), OperadoresFiltros.CONTENIDO, New TConjunto(pFiltro))
+            Query.WhereOR(New TField("B", "Articulo_Nombre"), OperadoresFiltros.En, New TConjunto(pFiltro))
+            Query.WhereOR(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pFiltro))
 
-            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascending)
+            Query.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
 
             If Query.Open Then
                 _Eof = False

@@ -22,11 +22,11 @@ Partial Public Class TConteoProducto
 
         ' Left joins keep every count line even when the item has no info row or no warehouse row.
         ' In that case the name, lot, expiry and position columns come back null.
-        Dim joinTable As New TJoin(TTipoJoin.JoinLeft, TablaInfo, "B", True)
+        Dim joinTable As New TJoin(TTipoJoin.Left, TablaInfo, "B", True)
         joinTable.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
         joinTable.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
-        Dim joinTableX As New TJoin(TTipoJoin.JoinLeft, TablaX, "C", True)
+        Dim joinTableX As New TJoin(TTipoJoin.Left, TablaX, "C", True)
         joinTableX.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
         joinTableX.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
         joinTableX.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TField("C", "Bodega_id"))
@@ -121,7 +121,7 @@ Partial Public Class TConteoProducto
         ' An inner join on the summed sub-count, so only items with at least one line in an
         ' approved sub-count appear. Count lines that no approved sub-count reached are left out
         ' rather than shown with zero.
-        Dim joinTable2 As New TJoin(TTipoJoin.JoinInner, SubQry, "D")
+        Dim joinTable2 As New TJoin(TTipoJoin.Inner, SubQry, "D")
         joinTable2.Where(New TField("D", "Articulo_id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 
         Dim vSql As New TQuery(_Transaccion.Conexion)

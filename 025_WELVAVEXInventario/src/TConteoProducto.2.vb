@@ -79,7 +79,7 @@ Partial Public Class TConteoProducto
             'Creamos el Join entre la tabla temporal a bulkear y la tabla de valor
             Dim _JoinTemporal As TJoin
 
-            _JoinTemporal = New TJoin(TTipoJoin.InnerJoin, NombreTablaTemporal_Base, "B", True)
+            _JoinTemporal = New TJoin(TTipoJoin.Inner, NombreTablaTemporal_Base, "B", True)
             _JoinTemporal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             _JoinTemporal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             _JoinTemporal.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))

@@ -254,7 +254,7 @@ Partial Public Class TConteoProducto
             Modificar.From(MyJoin)
             ' The left join with a null on the lot side keeps only lot numbers that are not yet in
             ' Articulo_Lote, so lots that already exist are not inserted again.
-            Modificar.Where(New TField("B", "Emp_Id"), OperadoresFiltros.EsNulo, Nothing)
+            Modificar.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
 
             If Not Modificar.Execute Then
                 Throw New Exception(Modificar.MSG_Error)

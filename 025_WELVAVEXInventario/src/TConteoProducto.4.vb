@@ -80,7 +80,7 @@ Partial Public Class TConteoProducto
 
             ' The left join combined with the B.Emp_Id IS NULL filter keeps only lots that
             ' Articulo_Lote does not yet have for this company and article.
-            Dim Jo As New TJoin(TTipoJoin.LEFT_JOIN, "Articulo_Lote", "B", True)
+            Dim Jo As New TJoin(TTipoJoin.Left, "Articulo_Lote", "B", True)
             Jo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Jo.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
             Jo.Where(New TField("A", "Lote_Numero"), OperadoresFiltros.Igual, New TField("B", "Lote_Numero"))
@@ -98,7 +98,7 @@ Partial Public Class TConteoProducto
             qInsertLoteA.Into("Lote_Fecha_Ingreso", New TValue(Now))
             qInsertLoteA.From(New TFrom(sTabla, "A", True))
             qInsertLoteA.From(Jo)
-            qInsertLoteA.Where(New TField("B", "Emp_Id"), OperadoresFiltros.vbISNULL, Nothing)
+            qInsertLoteA.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
 
             If qInsertLoteA.Execute = False Then
                 Throw New Exception(qInsertLoteA.MSG_Error)
@@ -229,13 +229,13 @@ Partial Public Class TConteoProducto
 
             ' These are inner joins, so count-detail rows with no Articulo_x_Sucursal or
             ' Articulo_X_Bodega row are left unchanged.
-            Dim j As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_x_Sucursal", "B", True)
+            Dim j As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
             j.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             j.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             j.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
 
-            Dim k As New TJoin(TTipoJoin.INNER_JOIN, "Articulo_X_Bodega", "C", True)
+            Dim k As New TJoin(TTipoJoin.Inner, "Articulo_X_Bodega", "C", True)
             k.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             k.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             k.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("C", "Bodega_Id"))

@@ -19,15 +19,15 @@ Partial Public Class TConteoProducto
             CASE_Montos.AddWhen(New TValue(1), New TField("Descuento_Porcentaje"))
 
             ' This is an inner join, so a discount with no row for the branch never applies.
-            Dim JOIN_Sucursal As New TJoin(TTipoJoin.INNER_JOIN, "Descuento_Venta_Sucursal", "B", True)
+            Dim JOIN_Sucursal As New TJoin(TTipoJoin.Inner, "Descuento_Venta_Sucursal", "B", True)
             JOIN_Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             JOIN_Sucursal.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("B", "Descuento_ID"))
 
-            Dim JOIN_Articulo As New TJoin(TTipoJoin.INNER_JOIN, "Descuento_Venta_Articulo", "C", True)
+            Dim JOIN_Articulo As New TJoin(TTipoJoin.Inner, "Descuento_Venta_Articulo", "C", True)
             JOIN_Articulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JOIN_Articulo.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("C", "Descuento_ID"))
 
-            Dim JOIN_Det_Prod As New TJoin(TTipoJoin.INNER_JOIN, "INV_Conteo_Detalle", "E", True)
+            Dim JOIN_Det_Prod As New TJoin(TTipoJoin.Inner, "INV_Conteo_Detalle", "E", True)
             JOIN_Det_Prod.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             JOIN_Det_Prod.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
@@ -64,13 +64,13 @@ Partial Public Class TConteoProducto
             Sql.Where(New TField("A", "Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TValue(0))
             ' Style 112 renders today as yyyymmdd with no time part, so the range is checked by
             ' calendar day and both end days are included.
-            Sql.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual_que, New TField("Convert(Varchar,Getdate(),112)"))
-            Sql.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual_que, New TField("Convert(Varchar,Getdate(),112)"))
+            Sql.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+            Sql.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
             ' Style 114 keeps only the time of day, and converting it back to Datetime places it
             ' on SQL Server's base date. The hour columns must sit on that same date for these
             ' comparisons to hold. A window that crosses midnight never matches.
-            Sql.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_o_Igual_que, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
-            Sql.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_o_Igual_que, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+            Sql.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+            Sql.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
             ' .NET numbers Sunday as 0, so it is mapped to 7 to give columns Descuento_Dia1
             ' (Monday) to Descuento_Dia7 (Sunday); Wednesday gives Descuento_Dia3. The weekday
             ' comes from this machine's clock, while the date and time checks use the database
@@ -95,21 +95,21 @@ Partial Public Class TConteoProducto
         Dim sql As TUpdate
         Try
 
-            Dim JOIN_Sucursal As New TJoin(TTipoJoin.INNER_JOIN, "Descuento_Venta_Sucursal", "B", True)
+            Dim JOIN_Sucursal As New TJoin(TTipoJoin.Inner, "Descuento_Venta_Sucursal", "B", True)
             JOIN_Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             JOIN_Sucursal.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("B", "Descuento_ID"))
 
-            Dim JOIN_Art As New TJoin(TTipoJoin.INNER_JOIN, "Descuento_Venta_Categoria", "C", True)
+            Dim JOIN_Art As New TJoin(TTipoJoin.Inner, "Descuento_Venta_Categoria", "C", True)
             JOIN_Art.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             JOIN_Art.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("C", "Descuento_ID"))
 
             ' Expands the category to its articles so the update can reach count lines by
             ' Articulo_Id.
-            Dim JOIN_Art_Prod As New TJoin(TTipoJoin.INNER_JOIN, "Articulo", "D", True)
+            Dim JOIN_Art_Prod As New TJoin(TTipoJoin.Inner, "Articulo", "D", True)
             JOIN_Art_Prod.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             JOIN_Art_Prod.Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))
 
-            Dim JOIN_Det_Prod As New TJoin(TTipoJoin.INNER_JOIN, "INV_Conteo_Detalle", "E", True)
+            Dim JOIN_Det_Prod As New TJoin(TTipoJoin.Inner, "INV_Conteo_Detalle", "E", True)
             JOIN_Det_Prod.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             JOIN_Det_Prod.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
@@ -141,15 +141,15 @@ Partial Public Class TConteoProducto
             sql.Where(New TField("A", "Descuento_Aplica_Automatico"), OperadoresFiltros.Igual, New TValue(1))
             sql.Where(New TField("A", "Descuento_Aplica_Pago_Tarjeta"), OperadoresFiltros.Igual, New TValue(0))
             sql.Where(New TField("A", "Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TValue(0))
-            sql.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.Menor_o_Igual_que, New TField("Convert(Varchar,Getdate(),112)"))
-            sql.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.Mayor_o_Igual_que, New TField("Convert(Varchar,Getdate(),112)"))
-            sql.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.Menor_o_Igual_que, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
-            sql.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.Mayor_o_Igual_que, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+            sql.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+            sql.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+            sql.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+            sql.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
             sql.Where(New TField("A", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
             ' Lines that already hold this amount are skipped. The product routine has no such
             ' filter, so it rewrites every matching line.
-            sql.Where(New TField("E", "Detalle_Desc_Porc_Venta"), OperadoresFiltros.Distinto, CASE_Montos)
+            sql.Where(New TField("E", "Detalle_Desc_Porc_Venta"), OperadoresFiltros.Diferente, CASE_Montos)
 
             If sql.Execute() = False Then
                 Throw New Exception(sql.MSG_Error)

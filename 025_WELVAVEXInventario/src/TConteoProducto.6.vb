@@ -22,19 +22,19 @@ Partial Public Class TConteoProducto
             ' article (D) and article to count line (E). The WHERE filters on B and E reject the
             ' null rows, so these act as inner joins. A discount with no row for this branch never
             ' applies.
-            Dim J As New TJoin(TTipoJoin.Left_Join, "Descuento_Venta_Sucursal", "B", True)
+            Dim J As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             J.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             J.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("B", "Descuento_ID"))
 
-            Dim J0 As New TJoin(TTipoJoin.Left_Join, "Descuento_Venta_Departamento", "C", True)
+            Dim J0 As New TJoin(TTipoJoin.Left, "Descuento_Venta_Departamento", "C", True)
             J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             J0.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("C", "Descuento_ID"))
 
-            Dim J1 As New TJoin(TTipoJoin.Left_Join, "Articulo", "D", True)
+            Dim J1 As New TJoin(TTipoJoin.Left, "Articulo", "D", True)
             J1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             J1.Where(New TField("C", "Depto_Id"), OperadoresFiltros.Igual, New TField("D", "Depto_Id"))
 
-            Dim J2 As New TJoin(TTipoJoin.Left_Join, "INV_Conteo_Detalle", "E", True)
+            Dim J2 As New TJoin(TTipoJoin.Left, "INV_Conteo_Detalle", "E", True)
             J2.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J2.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
@@ -70,12 +70,12 @@ Partial Public Class TConteoProducto
 
                 ' Style 112 gives yyyymmdd with no time part, so a discount whose final date is
                 ' today matches all day.
-                Up.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TField("Convert(Varchar,Getdate(),112)"))
-                Up.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TField("Convert(Varchar,Getdate(),112)"))
+                Up.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+                Up.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
                 ' Style 114 keeps only hh:mi:ss:mmm, and converting it back gives today's time on
                 ' the base day. The hour columns are compared by time of day only.
-                Up.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
-                Up.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+                Up.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+                Up.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
                 ' .NET numbers Sunday as 0, so it becomes 7 and the column suffix runs Monday=1
                 ' through Sunday=7. Wednesday reads Descuento_Dia3. The weekday comes from this
                 ' machine's clock, while the date and time come from the server's GETDATE.
@@ -111,19 +111,19 @@ Partial Public Class TConteoProducto
     Private Function Aplicar_Modifica_Detalle_Descuento_Proveedor() As Boolean
         Try
 
-            Dim J As New TJoin(TTipoJoin.Left_Join, "Descuento_Venta_Sucursal", "B", True)
+            Dim J As New TJoin(TTipoJoin.Left, "Descuento_Venta_Sucursal", "B", True)
             J.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             J.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("B", "Descuento_ID"))
 
-            Dim J0 As New TJoin(TTipoJoin.Left_Join, "Descuento_Venta_Proveedor", "C", True)
+            Dim J0 As New TJoin(TTipoJoin.Left, "Descuento_Venta_Proveedor", "C", True)
             J0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             J0.Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TField("C", "Descuento_ID"))
 
-            Dim J1 As New TJoin(TTipoJoin.Left_Join, "Articulo_X_Proveedor", "D", True)
+            Dim J1 As New TJoin(TTipoJoin.Left, "Articulo_X_Proveedor", "D", True)
             J1.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             J1.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField("D", "Prov_Id"))
 
-            Dim J2 As New TJoin(TTipoJoin.Left_Join, "INV_Conteo_Detalle", "E", True)
+            Dim J2 As New TJoin(TTipoJoin.Left, "INV_Conteo_Detalle", "E", True)
             J2.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             J2.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
@@ -155,10 +155,10 @@ Partial Public Class TConteoProducto
                 Up.Where(New TField("A", "Descuento_Aplica_Pago_Tarjeta"), OperadoresFiltros.Igual, New TValue(0))
                 Up.Where(New TField("A", "Descuento_Aplica_Cliente"), OperadoresFiltros.Igual, New TValue(0))
 
-                Up.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorIgual, New TField("Convert(Varchar,Getdate(),112)"))
-                Up.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorIgual, New TField("Convert(Varchar,Getdate(),112)"))
-                Up.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
-                Up.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+                Up.Where(New TField("A", "Descuento_Fecha_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+                Up.Where(New TField("A", "Descuento_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Varchar,Getdate(),112)"))
+                Up.Where(New TField("A", "Descuento_Hora_Inicio"), OperadoresFiltros.MenorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
+                Up.Where(New TField("A", "Descuento_Hora_Final"), OperadoresFiltros.MayorOIgual, New TField("Convert(Datetime,Convert(Varchar,Getdate(),114))"))
                 Up.Where(New TField("A", "Descuento_Dia" & IIf(Now.DayOfWeek = DayOfWeek.Sunday, "7", Now.DayOfWeek)), OperadoresFiltros.Diferente, New TValue(0))
 
                 Up.Where(New TField("E", "Detalle_Desc_Porc_Venta"), OperadoresFiltros.Menor, New TField("A", "Descuento_Monto"))

@@ -52,11 +52,11 @@ Partial Public Class TConteoProducto
 
             ' The cost is rounded to two decimals before multiplying, so the header totals use the
             ' same unit cost stored on the detail lines. For example, 12.346 becomes 12.35.
-            Dim ls_Campo_Subtotal As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Multiplicacion, Ls_Campo_Cantidades)
+            Dim ls_Campo_Subtotal As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Mult, Ls_Campo_Cantidades)
 
-            Dim ls_Campo_Precio_Total As New TExpOperation(New TField("B", "AxS_Precio1"), OperacionExp.Multiplicacion, Ls_Campo_Cantidades)
+            Dim ls_Campo_Precio_Total As New TExpOperation(New TField("B", "AxS_Precio1"), OperacionExp.Mult, Ls_Campo_Cantidades)
 
-            Dim Ls_From_Conteo_Detalle As New TJoin(TTipoJoin.Inner_join, "Articulo_x_Sucursal", "B", True)
+            Dim Ls_From_Conteo_Detalle As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
             Ls_From_Conteo_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Ls_From_Conteo_Detalle.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             Ls_From_Conteo_Detalle.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
@@ -152,8 +152,8 @@ Partial Public Class TConteoProducto
                 ' The rate is applied after the insert because the sums only exist once the row is
                 ' stored. For example, 1,000.00 at a rate of 25 gives 40.00. A zero rate makes
                 ' this update fail, and the method then returns False.
-                .SetValue("Mov_Subtotal_Dolar", New TExpOperation(New TField("Mov_Subtotal_Dolar"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
-                .SetValue("Mov_Subtotal_Ant_Dolar", New TExpOperation(New TField("Mov_Subtotal_Ant_Dolar"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
+                .SetValue("Mov_Subtotal_Dolar", New TExpOperation(New TField("Mov_Subtotal_Dolar"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
+                .SetValue("Mov_Subtotal_Ant_Dolar", New TExpOperation(New TField("Mov_Subtotal_Ant_Dolar"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
 
                 .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 .Where(New TField("Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
@@ -167,9 +167,9 @@ Partial Public Class TConteoProducto
             Ls_Actualizar_Mov_Encabezado = Nothing
 
             '---------------------------------------------------------
-            Dim Ls_Campo_SubTotal_Detalle As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Multiplicacion, Ls_Campo_Cantidades, "Detalle_SubTotal")
+            Dim Ls_Campo_SubTotal_Detalle As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Mult, Ls_Campo_Cantidades, "Detalle_SubTotal")
             ' This is the rounded unit cost converted with the same rate as the header.
-            Dim Ls_Costo_Unitario_Dolar As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto), "Detalle_Costo_Unitario_Dolar")
+            Dim Ls_Costo_Unitario_Dolar As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto), "Detalle_Costo_Unitario_Dolar")
 
             Dim Ls_Detalle_Conteo As New TQuery(_Transaccion.Conexion)
             With Ls_Detalle_Conteo

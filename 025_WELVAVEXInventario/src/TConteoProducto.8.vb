@@ -42,8 +42,8 @@ Partial Public Class TConteoProducto
             Dim xCant As New TExpOperation(New TField("A", "Detalle_Existencia_Final"), OperacionExp.Resta, New TField("A", "Detalle_Existencia_Conteo"), "Detalle_Cantidad")
             ' The unit cost is rounded to two decimals before multiplying. Detail subtotals use
             ' the same expression, so the header sums match the detail lines.
-            Dim xPrecio As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Multiplicacion, xCant)
-            Dim xTotal As New TExpOperation(New TField("B", "AxS_Precio1"), OperacionExp.Multiplicacion, xCant)
+            Dim xPrecio As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Mult, xCant)
+            Dim xTotal As New TExpOperation(New TField("B", "AxS_Precio1"), OperacionExp.Mult, xCant)
             ' This is an inner join. Count lines with no Articulo_x_Sucursal row for the branch
             ' are left out of the header sums and the detail lines.
             Dim xJoin As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "B", True)
@@ -120,11 +120,11 @@ Partial Public Class TConteoProducto
             Dim xUpdateMovEncabezado As New TUpdate(_Transaccion.Conexion)
             With xUpdateMovEncabezado
                 .Table = "Mov_Inventario_Encabezado"
-                .SetValue("Mov_Subtotal", New TExpOperation(New TField("Mov_Subtotal"), OperacionExp.Multiplicacion, New TValue(-1)))
-                .SetValue("Mov_Total", New TExpOperation(New TField("Mov_Total"), OperacionExp.Multiplicacion, New TValue(-1)))
-                .SetValue("Mov_Precio_Total", New TExpOperation(New TField("Mov_Precio_Total"), OperacionExp.Multiplicacion, New TValue(-1)))
-                .SetValue("Mov_Subtotal_Dolar", New TExpOperation(New TField("Mov_Subtotal_Dolar"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
-                .SetValue("Mov_Subtotal_Ant_Dolar", New TExpOperation(New TField("Mov_Subtotal_Ant_Dolar"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
+                .SetValue("Mov_Subtotal", New TExpOperation(New TField("Mov_Subtotal"), OperacionExp.Mult, New TValue(-1)))
+                .SetValue("Mov_Total", New TExpOperation(New TField("Mov_Total"), OperacionExp.Mult, New TValue(-1)))
+                .SetValue("Mov_Precio_Total", New TExpOperation(New TField("Mov_Precio_Total"), OperacionExp.Mult, New TValue(-1)))
+                .SetValue("Mov_Subtotal_Dolar", New TExpOperation(New TField("Mov_Subtotal_Dolar"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
+                .SetValue("Mov_Subtotal_Ant_Dolar", New TExpOperation(New TField("Mov_Subtotal_Ant_Dolar"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto)))
                 .Where(New TField("Emp_id"), Nothing, New TValue(_Cols.Emp_id))
                 .Where(New TField("Suc_id"), Nothing, New TValue(_Cols.Suc_id))
                 .Where(New TField("Bodega_id"), Nothing, New TValue(_Cols.bodega_Id))
@@ -137,10 +137,10 @@ Partial Public Class TConteoProducto
             End With
             xUpdateMovEncabezado = Nothing
 
-            Dim xCantidadCosto As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Multiplicacion, xCant)
+            Dim xCantidadCosto As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Mult, xCant)
             ' The dollar unit cost is the rounded local cost divided by the rate, and it is not
             ' negated.
-            Dim xCosto As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Division, New TValue(_Moneda_Tipo_Cambio.Col.Monto), "Detalle_Costo_Unitario_Dolar")
+            Dim xCosto As New TExpOperation(New TField("Convert(Money,Format(Detalle_Costo_Actual,'#,#0.00'))"), OperacionExp.Div, New TValue(_Moneda_Tipo_Cambio.Col.Monto), "Detalle_Costo_Unitario_Dolar")
 
             Dim xUpdate As New TQuery(_Transaccion.Conexion)
             With xUpdate
@@ -159,8 +159,8 @@ Partial Public Class TConteoProducto
                 .Selected(New TField("A", "Detalle_Desc_Porc_Venta"))
                 ' Quantity and subtotal are negated to match the header's sign. Final 10, counted
                 ' 7 and cost 12.50 give Detalle_Cantidad -3 and Detalle_SubTotal -37.50.
-                .Selected(New TExpOperation(xCant, OperacionExp.Multiplicacion, New TValue(-1), "Detalle_Cantidad"))
-                .Selected(New TExpOperation(xCantidadCosto, OperacionExp.Multiplicacion, New TValue(-1), "Detalle_SubTotal"))
+                .Selected(New TExpOperation(xCant, OperacionExp.Mult, New TValue(-1), "Detalle_Cantidad"))
+                .Selected(New TExpOperation(xCantidadCosto, OperacionExp.Mult, New TValue(-1), "Detalle_SubTotal"))
                 .Selected(xCosto)
                 .From(New TFrom("INV_Conteo_Detalle", "A", True))
                 .From(xJoin)

@@ -46,10 +46,10 @@ Partial Public Class TConteoProducto
             Q1.From(New TFrom("Mov_Inventario_Detalle", "A", True))
             ' pMov_Id alone does not select the lines. _Cols must hold the company, branch and
             ' warehouse of the count.
-            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Emp_id))
-            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Suc_id))
-            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Bodega_id))
-            Q1.Where(New TField("A", "Mov_Id"), OperadoresFiltros.Es, New TValue(pMov_Id))
+            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_id))
+            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Bodega_id))
+            Q1.Where(New TField("A", "Mov_Id"), OperadoresFiltros.Igual, New TValue(pMov_Id))
 
             If Not Q1.Execute Then
                 Throw New Exception(Q1.MSG_Error)
@@ -92,10 +92,10 @@ Partial Public Class TConteoProducto
             ' Each lot line is queued with its quantity, expiry date and applying user. No cost
             ' columns are written for lots.
             Q1.From(New TFrom("Mov_Inventario_Detalle_lote", "A", True))
-            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Emp_id))
-            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Suc_id))
-            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Bodega_id))
-            Q1.Where(New TField("A", "Mov_Id"), OperadoresFiltros.Es, New TValue(pMov_Id))
+            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_id))
+            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Bodega_id))
+            Q1.Where(New TField("A", "Mov_Id"), OperadoresFiltros.Igual, New TValue(pMov_Id))
 
             If Not Q1.Execute Then
                 Throw New Exception(Q1.MSG_Error)
@@ -136,22 +136,22 @@ Partial Public Class TConteoProducto
                 Q1.From(New TFrom("INV_Conteo_Detalle", "A", True))
                 Q1.From(New TFrom("Articulo_X_Bodega", "C", True))
 
-                Q1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Emp_id))
-                Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Es, New TField("B", "Emp_id"))
-                Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Suc_id))
-                Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Bodega_id))
-                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(Me._Cols.Tipo))
-                Q1.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Conteo_id))
+                Q1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+                Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+                Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_id))
+                Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Bodega_id))
+                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(Me._Cols.Tipo))
+                Q1.Where(New TField("A", "Conteo_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Conteo_id))
                 ' These are inner joins written as filters. A line is listed only if its article
                 ' has an Articulo_Info row and an Articulo_X_Bodega row for the same warehouse.
-                Q1.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Es, New TField("B", "Articulo_id"))
+                Q1.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
                 ' Only lines in state GU are printed.
-                Q1.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Es, New TValue("GU"))
+                Q1.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Igual, New TValue("GU"))
 
-                Q1.Where(New TField("C", "Emp_id"), OperadoresFiltros.Es, New TField("A", "Emp_id"))
-                Q1.Where(New TField("C", "Suc_id"), OperadoresFiltros.Es, New TField("A", "Suc_id"))
-                Q1.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Es, New TField("A", "Bodega_id"))
-                Q1.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Es, New TField("B", "Articulo_id"))
+                Q1.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                Q1.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_id"))
+                Q1.Where(New TField("C", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
+                Q1.Where(New TField("C", "Articulo_id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' Rows sort by shelf position A1, then A2, then A3, with the article name breaking
                 ' ties.
@@ -197,22 +197,22 @@ Partial Public Class TConteoProducto
 
         Q1.From(New TFrom("INV_Conteo_Encabezado", "A", True))
 
-        Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Emp_id))
-        Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Suc_id))
-        Q1.Where(New TField("A", "Conteo_Estado"), OperadoresFiltros.Es, New TValue(pEstado))
+        Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+        Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_id))
+        Q1.Where(New TField("A", "Conteo_Estado"), OperadoresFiltros.Igual, New TValue(pEstado))
         ' The comparison is strictly less than, so counts dated exactly pFecha are excluded.
-        Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.Es_Menor_Que, New TValue(pFecha))
+        Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.Menor, New TValue(pFecha))
 
         ' BOLETAJE maps to type 1 and DISTRIBUIDA to type 0 with Conteo_Tipo_TF 2. Any other text,
         ' including an empty string, counts type 0 with Conteo_Tipo_TF 1.
         If pTipo.ToUpper = "BOLETAJE" Then
-            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(1))
+            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(1))
         ElseIf pTipo.ToUpper = "DISTRIBUIDA" Then
-            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(0))
-            Q1.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Es, New TValue(2))
+            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(0))
+            Q1.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Igual, New TValue(2))
         Else
-            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(0))
-            Q1.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Es, New TValue(1))
+            Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(0))
+            Q1.Where(New TField("A", "Conteo_Tipo_TF"), OperadoresFiltros.Igual, New TValue(1))
         End If
 
         If Q1.Open Then
@@ -241,26 +241,26 @@ Partial Public Class TConteoProducto
             Q1.From(New TFrom("Bodega", "B", True))
             Q1.From(New TFrom("INV_Conteo_Encabezado", "A", True))
 
-            Q1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Emp_id))
-            Q1.Where(New TField("B", "Suc_id"), OperadoresFiltros.Es, New TValue(Me._Cols.Suc_id))
+            Q1.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_id))
+            Q1.Where(New TField("B", "Suc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_id))
 
 
-            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Es, New TField("B", "Emp_id"))
-            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Es, New TField("B", "Suc_id"))
+            Q1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            Q1.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
             ' Counts show only when their warehouse exists in Bodega for this company and branch.
-            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Es, New TField("B", "Bodega_id"))
+            Q1.Where(New TField("A", "Bodega_id"), OperadoresFiltros.Igual, New TField("B", "Bodega_id"))
 
             ' Both ends are inclusive. If Conteo_Fecha holds times, a pFechaHasta at midnight
             ' leaves out later rows from that day.
-            Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.Es_Mayor_Igual_Que, New TValue(pFechaDesde))
-            Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.Es_Menor_Igual_Que, New TValue(pFechaHasta))
+            Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+            Q1.Where(New TField("A", "Conteo_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
 
             ' Unlike ContarRegistros, there is no Conteo_Tipo_TF filter here. DISTRIBUIDA and
             ' every other non-BOLETAJE value list all type-0 counts.
             If pTipo.ToUpper = "BOLETAJE" Then
-                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(1))
+                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(1))
             Else
-                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Es, New TValue(0))
+                Q1.Where(New TField("A", "Conteo_Tipo"), OperadoresFiltros.Igual, New TValue(0))
             End If
 
             ' Conteo_Fecha only orders rows that share the same Conteo_id.

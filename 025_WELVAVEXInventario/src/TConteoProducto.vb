@@ -354,7 +354,7 @@ Partial Public Class TConteoProducto
             Cmd.Where(New TField("B", "Articulo_id"), , New TValue(pArticulo_Id))
             ' Descending equivalence puts the largest packaging unit first. For example, a box of
             ' 12 comes before a pack of 6 and then a single unit of 1.
-            Cmd.OrdenBy("B", "Tipo_Cantidad_Equivalencia", TipoOrden.DESC)
+            Cmd.OrdenBy("B", "Tipo_Cantidad_Equivalencia", TipoOrden.Descendente)
             If Cmd.Open Then
                 _Eof = Cmd.RowCount <= 0
 

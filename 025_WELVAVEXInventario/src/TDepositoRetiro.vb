@@ -208,7 +208,7 @@ Public Class TDepositoRetiro
 				oData.Selected(New TField("A", "Retiro_Usuario_Autoriza"))
 				' Cash available to deposit is the withdrawal minus the register float, e.g. 1500
 				' − 200 = 1300. The > 0 filter below applies to the gross Retiro_Efectivo.
-				oData.Selected(New TExpOperation(New TField("A", "Retiro_Efectivo"), OperacionExp.MENOS, New TField("A", "Retiro_FondoCaja"), "Retiro_Efectivo"))
+				oData.Selected(New TExpOperation(New TField("A", "Retiro_Efectivo"), OperacionExp.Resta, New TField("A", "Retiro_FondoCaja"), "Retiro_Efectivo"))
 				oData.Selected(New TValue(0, "Retiro_MonedaExt"))
 				oData.Selected(New TField("A", "Retiro_Cheque"))
 				oData.Selected(New TField("A", "Retiro_Tarjeta"))
@@ -236,7 +236,7 @@ Public Class TDepositoRetiro
 
 				oData1 = GeneraQueryAjusteManual("EF", Param.Empresa, Param.Sucursal, 0, Param.Moneda)
 				' Ordering is attached to the last query added to the union.
-				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.ASC)
+				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.Ascendente)
 
 				oUnion.AddSql(oData)
 				oUnion.AddSql(oData1)
@@ -317,7 +317,7 @@ Public Class TDepositoRetiro
 				oData.Where(New TField("B", "Autorizador_id"), OperadoresFiltros.Igual, New TField("E", "Autorizador_id"))
 
 				oData1 = GeneraQueryAjusteManual("TA", Param.Empresa, Param.Sucursal, 0, Param.Moneda)
-				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.ASC)
+				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.Ascendente)
 
 				oUnion.AddSql(oData)
 				oUnion.AddSql(oData1)
@@ -362,7 +362,7 @@ Public Class TDepositoRetiro
 				oData.Selected(New TValue(0, "Retiro_Deposito"))
                 oData.Selected(New TField("C", "Retiro_Estado"))
 				oData.Selected(New TValue("", "Retiro_Tipo"))
-                oData.Selected(New TExpOperation(New TField("C", "Moneda_Monto"), OperacionExp.POR, New TField("C", "Moneda_Cambio"), "Moneda_Monto"))
+                oData.Selected(New TExpOperation(New TField("C", "Moneda_Monto"), OperacionExp.Mult, New TField("C", "Moneda_Cambio"), "Moneda_Monto"))
                 oData.Selected(New TField("C", "Moneda_Cambio"))
                 oData.Selected(New TField("D", "Moneda_Simbolo"))
 				oData.From(New TFrom("Caja_Cierre_Retiro", "A", True))
@@ -385,7 +385,7 @@ Public Class TDepositoRetiro
                 oData.Where(New TField("C", "Moneda_id"), OperadoresFiltros.Igual, New TField("D", "Moneda_id"))
                 oData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
                 oData1 = GeneraQueryAjusteManual("EF", Param.Empresa, Param.Sucursal, 0, Param.Moneda)
-				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.ASC)
+				oData1.OrdenBy("A", "Retiro_Fecha", TipoOrden.Ascendente)
 
 				oUnion.AddSql(oData)
 				oUnion.AddSql(oData1)
@@ -511,7 +511,7 @@ Public Class TDepositoRetiro
 			oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
 			oData.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Mayor, New TValue(0))
 			oData.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-			oData.Where(New TField("B", "TipoDoc_id"), OperadoresFiltros.Distinto, New TValue(0))
+			oData.Where(New TField("B", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
 			oData.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 			oData.Where(New TField("B", "Ticket_Id"), OperadoresFiltros.Mayor, New TValue(0))
 			oData.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(4))
@@ -569,7 +569,7 @@ Public Class TDepositoRetiro
 			oData1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
             oData1.Where(New TField("A", "Banco_Id"), OperadoresFiltros.Mayor, New TValue(0))
             oData1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-            oData1.Where(New TField("B", "TipoDoc_id"), OperadoresFiltros.Distinto, New TValue(0))
+            oData1.Where(New TField("B", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             oData1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             oData1.Where(New TField("B", "Factura_Id"), OperadoresFiltros.Mayor, New TValue(0))
             oData1.Where(New TField("B", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(4))
@@ -709,7 +709,7 @@ Public Class TDepositoRetiro
             ' checked against Deposito_Detalle_Cheque. They leave the list only when their
             ' Ajuste_Estado stops being AP.
             Dim oData4 As TQuery = GeneraQueryAjusteManual("CH", pParam.Empresa, pParam.Sucursal, 0, pParam.Moneda)
-            oData4.OrdenBy("B", "Pago_Fecha", TipoOrden.ASC)
+            oData4.OrdenBy("B", "Pago_Fecha", TipoOrden.Ascendente)
 
 
 			oUnion.AddSql(oData)
@@ -824,7 +824,7 @@ Public Class TDepositoRetiro
 					End If
 
 					oData.Where(New TField("A", "Ajuste_Estado"), OperadoresFiltros.Igual, New TValue("'AP'"))
-					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.In, New TValue("EF"))
+					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.En, New TValue("EF"))
 					oData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 					oData.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TValue(pMoneda_id))
 				Case "CH"
@@ -860,7 +860,7 @@ Public Class TDepositoRetiro
 					End If
 
 					oData.Where(New TField("A", "Ajuste_Estado"), OperadoresFiltros.Igual, New TValue("'AP'"))
-					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.In, New TValue("CH"))
+					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.En, New TValue("CH"))
 					oData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 					oData.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TValue(pMoneda_id))
 				Case "TA"
@@ -900,7 +900,7 @@ Public Class TDepositoRetiro
 					oData.Where(New TField("A", "Tarjeta_id"), OperadoresFiltros.Igual, New TField("D", "Tarjeta_id"))
 					oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
 					oData.Where(New TField("A", "Autorizador_id"), OperadoresFiltros.Igual, New TField("E", "Autorizador_id"))
-					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.In, New TConjunto("'TA'"))
+					oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.En, New TConjunto("'TA'"))
 					oData.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TValue(pMoneda_id))
 				' In local currency an unrecognised pTipo returns a query with no columns or
 				' tables.
@@ -952,7 +952,7 @@ Public Class TDepositoRetiro
 			End If
 
 			oData.Where(New TField("A", "Ajuste_Estado"), OperadoresFiltros.Igual, New TValue("'AP'"))
-			oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.In, New TConjunto("'EF','CH'"))
+			oData.Where(New TField("A", "Ajuste_Tipo"), OperadoresFiltros.En, New TConjunto("'EF','CH'"))
 			oData.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TField("B", "Usuario_Id"))
 			oData.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
 			oData.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TField("C", "Moneda_id"))
@@ -1320,9 +1320,9 @@ Public Class TDepositoRetiro
 		Try
 			Dim oData As New TStoreProcedure(_Transaccion.Conexion)
 			oData.SpName = "Inv_Deposito_Envia_Banco"
-			oData.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.IN)
-			oData.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.IN)
-			oData.Param(New TValue(_Cols.Deposito_Id), TTipoParamSP.IN)
+			oData.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+			oData.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+			oData.Param(New TValue(_Cols.Deposito_Id), TTipoParamSP.Input)
 
 			If Not oData.Execute Then
 				_MsgError = oData.MSG_Error
@@ -1466,7 +1466,7 @@ Public Class TDepositoRetiro
 						oData1.Clear()
 						oUnion.Clear()
 
-						Dim oMultiply As New TExpOperation(New TField("A", "Moneda_Monto"), OperacionExp.POR, New TField("A", "Moneda_Cambio"), "Moneda_Monto_Base")
+						Dim oMultiply As New TExpOperation(New TField("A", "Moneda_Monto"), OperacionExp.Mult, New TField("A", "Moneda_Cambio"), "Moneda_Monto_Base")
 
 						oData.Selected(New TField("A", "Caja_Id"))
 						oData.Selected(New TField("A", "Cierre_Id"))
@@ -1484,12 +1484,12 @@ Public Class TDepositoRetiro
 						oData.Where(New TField("Retiro_Id"), OperadoresFiltros.Igual, New TValue(roDetalle("Retiro_Id")))
 						oData.Where(New TField("Moneda_id"), OperadoresFiltros.Igual, New TValue(_Cols.Moneda_id))
 
-						Dim oMultiply1 As New TExpOperation(New TField("A", "Ajuste_Total"), OperacionExp.POR, New TField("A", "Moneda_Cambio"), "Moneda_Monto_Base")
+						Dim oMultiply1 As New TExpOperation(New TField("A", "Ajuste_Total"), OperacionExp.Mult, New TField("A", "Moneda_Cambio"), "Moneda_Monto_Base")
 						' The casts give the adjustment branch the same first two columns as
 						' Caja_Id and Cierre_Id in the currency branch. The union takes its column
 						' names from the first query, so Ajuste_id arrives as Retiro_Id.
-						oData1.Selected(New TCast(New TValue(0), TypeField.Entero))
-						oData1.Selected(New TCast(New TValue(0), TypeField.Entero))
+						oData1.Selected(New TCast(New TValue(0), TypeField.Int))
+						oData1.Selected(New TCast(New TValue(0), TypeField.Int))
 						oData1.Selected(New TField("A", "Ajuste_id"))
 						oData1.Selected(New TField("A", "Moneda_Id"))
 						oData1.Selected(New TField("A", "Ajuste_Total"))

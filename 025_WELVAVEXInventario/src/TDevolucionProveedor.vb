@@ -273,8 +273,8 @@ Public Class TDevolucionProveedor
                 .Where(New TField("A", "Bodega_Id"), , New TValue(Param.Bodega))
                 .Where(New TField("A", "Devolucion_Estado"), , New TValue(Param.Estado))
                 ' Both date bounds are inclusive.
-                .Where(New TField("A", "Devolucion_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(Param.FechaDesde))
-                .Where(New TField("A", "Devolucion_Fecha"), OperadoresFiltros.Menor_Igual_Que, New TValue(Param.FechaHasta))
+                .Where(New TField("A", "Devolucion_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                .Where(New TField("A", "Devolucion_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 ' Joining Proveedor drops returns whose supplier is missing for that company.
                 .Where(New TField("B", "Emp_Id"), , New TField("A", "Emp_Id"))
                 .Where(New TField("B", "Prov_Id"), , New TField("A", "Proveedor_Id"))

@@ -219,7 +219,7 @@ Partial Public Class TFacturaInv
             sqlDevoluciones.Selected(New TField("A", "Factura_Id", "Id"))
             sqlDevoluciones.Selected(CsTipo)
             ' The date comes back as text in month-day-year format, not as a date value.
-            sqlDevoluciones.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.MesDiaAno, "Fecha"))
+            sqlDevoluciones.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.MMddYYYY, "Fecha"))
             sqlDevoluciones.Selected(New TField("A", "Factura_Total", "Total"))
             sqlDevoluciones.From(New TFrom("Ticket_Encabezado", "A", True))
             sqlDevoluciones.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
@@ -229,15 +229,15 @@ Partial Public Class TFacturaInv
                 sqlDevoluciones.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pParam.TipoElemento))
 
             Else
-                sqlDevoluciones.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.IN_, New TConjunto(TTipoDoc.Contado & "," & TTipoDoc.Credito))
+                sqlDevoluciones.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(TTipoDoc.Contado & "," & TTipoDoc.Credito))
 
             End If
             sqlDevoluciones.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             sqlDevoluciones.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
             ' The date range is inclusive at both ends, Factura_Fecha >= FechaDesde and <=
             ' FechaHasta.
-            sqlDevoluciones.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            sqlDevoluciones.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            sqlDevoluciones.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            sqlDevoluciones.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
 
             ' A Cliente of 0 or below leaves out the client filter, so all clients are listed.
             If pParam.Cliente > 0 Then
@@ -247,7 +247,7 @@ Partial Public Class TFacturaInv
 
             sqlFactufas.Selected(New TField("A", "Factura_Id", "Id"))
             sqlFactufas.Selected(CsTipo)
-            sqlFactufas.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.MesDiaAno, "Fecha"))
+            sqlFactufas.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.MMddYYYY, "Fecha"))
             sqlFactufas.Selected(New TField("A", "Factura_Total", "Total"))
             sqlFactufas.From(New TFrom("Factura_Encabezado", "A", True))
             sqlFactufas.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
@@ -256,12 +256,12 @@ Partial Public Class TFacturaInv
             If pParam.TipoElemento <> 100 Then
                 sqlFactufas.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pParam.TipoElemento))
             Else
-                sqlFactufas.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.IN_, New TConjunto(TTipoDoc.Contado & "," & TTipoDoc.Credito))
+                sqlFactufas.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(TTipoDoc.Contado & "," & TTipoDoc.Credito))
             End If
             sqlFactufas.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             sqlFactufas.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
-            sqlFactufas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            sqlFactufas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            sqlFactufas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            sqlFactufas.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
 
             If pParam.Cliente > 0 Then
                 sqlFactufas.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pParam.Cliente))

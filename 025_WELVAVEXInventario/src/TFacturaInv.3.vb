@@ -27,7 +27,7 @@ Partial Public Class TFacturaInv
 
             lComm.Selected(New TField("A", "Factura_Id", "Id"))
             lComm.Selected(lExpresion)
-            lComm.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, "Fecha"))
+            lComm.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             lComm.Selected(New TField("A", "Factura_Total", "Total"))
 
             lComm.From(New TFrom("Ticket_Encabezado", "A", True))
@@ -39,13 +39,13 @@ Partial Public Class TFacturaInv
             If pParam.TipoElemento <> 100 Then
                 lComm.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pParam.TipoElemento))
             Else
-                lComm.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Include, New TConjunto(TTipoDoc.CONTADO & "," & TTipoDoc.CREDITO))
+                lComm.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(TTipoDoc.CONTADO & "," & TTipoDoc.CREDITO))
             End If
             lComm.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             lComm.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
 
-            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
             ' A Cliente of zero or less means no customer filter.
             If pParam.Cliente > 0 Then
                 lComm.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pParam.Cliente))
@@ -68,7 +68,7 @@ Partial Public Class TFacturaInv
             ' ticket query for the union to open.
             lComm2.Selected(New TField("A", "Factura_Id", "Id"))
             lComm2.Selected(lExpresion)
-            lComm2.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, "Fecha"))
+            lComm2.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             lComm2.Selected(New TField("A", "Factura_Total", "Total"))
 
             lComm2.From(New TFrom("Factura_Encabezado", "A", True))
@@ -78,13 +78,13 @@ Partial Public Class TFacturaInv
             If pParam.TipoElemento <> 100 Then
                 lComm2.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pParam.TipoElemento))
             Else
-                lComm2.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Include, New TConjunto(TTipoDoc.CONTADO & "," & TTipoDoc.CREDITO))
+                lComm2.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(TTipoDoc.CONTADO & "," & TTipoDoc.CREDITO))
             End If
             lComm2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             lComm2.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
 
-            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
             If pParam.Cliente > 0 Then
                 lComm2.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(pParam.Cliente))
             End If
@@ -139,7 +139,7 @@ Partial Public Class TFacturaInv
             ' The constant "NA" keeps the same four columns (Id, Tipo, Fecha, Total) as
             ' List_Con_Articulo.
             lComm.Selected(New TValue("NA", "Tipo"))
-            lComm.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, "Fecha"))
+            lComm.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             lComm.Selected(New TField("A", "Factura_Total", "Total"))
 
             lComm.From(New TFrom("Ticket_Encabezado", "A", True))
@@ -149,13 +149,13 @@ Partial Public Class TFacturaInv
             lComm.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             lComm.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
             ' Both date bounds are inclusive.
-            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            lComm.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
 
 
             lComm2.Selected(New TField("A", "Factura_Id", "Id"))
             lComm2.Selected(New TValue("NA", "Tipo"))
-            lComm2.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.FechaCorta, "Fecha"))
+            lComm2.Selected(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY, "Fecha"))
             lComm2.Selected(New TField("A", "Factura_Total", "Total"))
 
             lComm2.From(New TFrom("Factura_Encabezado", "A", True))
@@ -164,8 +164,8 @@ Partial Public Class TFacturaInv
             lComm2.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pParam.TipoElemento))
             lComm2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
             lComm2.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
-            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(pParam.FechaDesde))
-            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor_Igual, New TValue(pParam.FechaHasta))
+            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            lComm2.Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
 
             vUnion.AddSql(lComm)
             vUnion.AddSql(lComm2)

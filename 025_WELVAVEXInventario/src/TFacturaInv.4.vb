@@ -72,7 +72,7 @@ Partial Public Class TFacturaInv
             ' The printed number joins the requested branch and register with the return
             ' number, using the "-" separator that is passed in. For example, Sucursal 1, Caja
             ' 2 and Factura_Id 345 give "1-2-345".
-            Select_Encabezado.Selected(New TConcat(New TValue(pParam.Sucursal & "-" & pParam.Caja), New TCast(New TField("A", "Factura_Id"), TypeField.[String]), "Factura_Id", "-"))
+            Select_Encabezado.Selected(New TConcat(New TValue(pParam.Sucursal & "-" & pParam.Caja), New TCast(New TField("A", "Factura_Id"), TypeField.Varchar), "Factura_Id", "-"))
             Select_Encabezado.Selected(New TField("G", "Devolucion_Id"))
             ' The original sale's number is aliased Suc_Factura_Id so it does not clash with
             ' the formatted Factura_Id column. The contingency lookup below uses it as the
@@ -180,7 +180,7 @@ Partial Public Class TFacturaInv
             Select_Encabezado_Credito.Selected(New TField("E", "Cliente_Fax"))
             Select_Encabezado_Credito.Selected(New TField("A", "Usuario_Id"))
             Select_Encabezado_Credito.Selected(New TField("F", "Usuario_Nombre"))
-            Select_Encabezado_Credito.Selected(New TConcat(New TValue(pParam.Sucursal & "-" & pParam.Caja), New TCast(New TField("A", "Factura_Id"), TypeField.[String]), "Factura_Id", "-"))
+            Select_Encabezado_Credito.Selected(New TConcat(New TValue(pParam.Sucursal & "-" & pParam.Caja), New TCast(New TField("A", "Factura_Id"), TypeField.Varchar), "Factura_Id", "-"))
             Select_Encabezado_Credito.Selected(New TField("G", "Devolucion_Id"))
             Select_Encabezado_Credito.Selected(New TField("G", "Factura_id", "Suc_Factura_Id"))
             Select_Encabezado_Credito.Selected(New TField("G", "TipoDoc_Factura"))

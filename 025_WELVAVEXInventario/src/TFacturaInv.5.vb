@@ -11,7 +11,7 @@ Partial Public Class TFacturaInv
         Try
 
             'NOTA: Facturas de servicio solo va a tener un detalle así que esta reimpresion
-            Dim Join1 As New TJoin(TTipoJoin.Outer, "PV_Servicio", "PVS", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "PV_Servicio", "PVS", True)
             Join1.Where(New TField("FDS", "Emp_id"), OperadoresFiltros.Igual, New TField("PVS", "Emp_Id"))
             Join1.Where(New TField("FDS", "Servicio_id"), OperadoresFiltros.Igual, New TField("PVS", "Servicio_Id"))
 
@@ -79,7 +79,7 @@ Partial Public Class TFacturaInv
     Private Function Carga_Impuesto_Reimpresion(pParam As WELVAVEX.AccesoTablas.ParamFilter, pTabla As String) As Boolean
         Carga_Impuesto_Reimpresion = True
         Try
-            Dim Join1 As New TJoin(TTipoJoin.Outer, "Impuesto", "I", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Impuesto", "I", True)
             Join1.Where(New TField("FDI", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
             Join1.Where(New TField("FDI", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("I", "Impuesto_Id"))
 

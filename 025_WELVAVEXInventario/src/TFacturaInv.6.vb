@@ -180,7 +180,7 @@ Partial Public Class TFacturaInv
 
             ' A left join keeps invoices that have no return. If several returns match, the
             ' header comes back once per return.
-            Dim Tabla_Devolucion As New TJoin(TTipoJoin.Left_Join, "Factura_Devolucion", "FD")
+            Dim Tabla_Devolucion As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD")
             Tabla_Devolucion.Where(New TField("A", "Emp_Id"), , New TField("FD", "Emp_Id"))
             ' The return stores the invoice keys in its own columns, TipoDoc_Factura,
             ' Suc_Factura and Caja_Factura. Only Factura_Id shares its name.

@@ -54,12 +54,12 @@ Partial Public Class TFacturaInv
             ' A left join is required so an invoice without a return still yields its header row.
             ' An inner join would make unreturned invoices look missing and send them to the
             ' history lookup.
-            Dim _Join As New TJoin(TTipoJoin.LeftJoin, "Factura_Devolucion", "FD", True)
-            _Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("FD", "Emp_Id"))
-            _Join.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("FD", "TipoDoc_Factura"))
-            _Join.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("FD", "Suc_Factura"))
-            _Join.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TField("FD", "Caja_Factura"))
-            _Join.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TField("FD", "Factura_Id"))
+            Dim _Join As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD", True)
+            _Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
+            _Join.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Factura"))
+            _Join.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Factura"))
+            _Join.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("FD", "Caja_Factura"))
+            _Join.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("FD", "Factura_Id"))
             ' *****************************************************************+++++++++++
             ' EN ESTA PRIMERA PARTE SE EJECUTA CONSULTA SOBRE LA TABLA "Ticket_Encabezado"
             ' *****************************************************************+++++++++++
@@ -141,11 +141,11 @@ Partial Public Class TFacturaInv
 
             ' The invoice is identified by five keys: company, document type, branch, register and
             ' invoice number. Every sub-query filters on the same five values taken from _Cols.
-            _Select.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            _Select.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            _Select.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            _Select.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            _Select.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            _Select.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Select.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            _Select.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If _Select.Open Then
                 ' *****************************************************************+++++++++++
@@ -302,11 +302,11 @@ Partial Public Class TFacturaInv
             Else
                 _Select.From(New TFrom("Ticket_Detalle_Servicio", "A", True))
             End If
-            _Select.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            _Select.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            _Select.Where(New TField("A", "Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            _Select.Where(New TField("A", "Factura_id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            _Select.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            _Select.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Select.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            _Select.Where(New TField("A", "Factura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
             If _Select.Open Then
                 _Select.Data.TableName = "Servicios"
                 pDtServicios = _Select.Data
@@ -349,11 +349,11 @@ Partial Public Class TFacturaInv
             Else
                 _Select.From(New TFrom("Ticket_Detalle_Servicio_Impuesto", "A", True))
             End If
-            _Select.Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(_Cols.TipoDoc_id))
-            _Select.Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            _Select.Where(New TField("A", "Caja_id"), OperadoresFiltros._Igual, New TValue(_Cols.Caja_Id))
-            _Select.Where(New TField("A", "Factura_id"), OperadoresFiltros._Igual, New TValue(_Cols.Factura_Id))
+            _Select.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            _Select.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            _Select.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            _Select.Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            _Select.Where(New TField("A", "Factura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If _Select.Open Then
                 _Select.Data.TableName = "Servicio_Impuesto"

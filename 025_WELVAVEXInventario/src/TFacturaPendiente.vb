@@ -133,17 +133,17 @@ Public Class TFacturaPendiente
             oData.From(New TFrom("Factura_Detalle_Pendiente_Entrega", "A", True))
             oData.From(New TFrom("Articulo", "B", True))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(Param.Empresa))
-            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._in, New TConjunto(Estados_Factura_Afectan))
-            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(Param.Sucursal))
-            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(Param.Caja))
-            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(Param.Id))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(Estados_Factura_Afectan))
+            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Param.Caja))
+            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("B", "Emp_Id"))
-            oData.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.algual, New TField("B", "Articulo_Id"))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            oData.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             ' This filter drops fully delivered lines. A line with 10 sold and 10 delivered is not
             ' listed.
-            oData.Where(New TField("A", "Detalle_Cantidad"), OperadoresFiltros.major, New TField("A", "Detalle_Entregado"))
+            oData.Where(New TField("A", "Detalle_Cantidad"), OperadoresFiltros.Mayor, New TField("A", "Detalle_Entregado"))
 
 
             If oData.Open Then
@@ -199,7 +199,7 @@ Public Class TFacturaPendiente
 
         oData.Selected(New TMax(New TField("A", "Pendiente_Id"), "Maximo"))
         oData.From(New TFrom("Inv_Pendiente_Entrega_Encabezado", "A", True))
-        oData.Where(New TField("Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
+        oData.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If oData.Open Then
             If IsDBNull(oData.Data.Rows(0)("Maximo")) Then
@@ -269,9 +269,9 @@ Public Class TFacturaPendiente
             Dim oData_Delete = New TDelete(_Transaccion.Conexion)
 
             oData_Delete.Table = "Inv_Pendiente_Entrega_Detalle"
-            oData_Delete.Where(New TField("Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-            oData_Delete.Where(New TField("Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-            oData_Delete.Where(New TField("Pendiente_Id"), OperadoresFiltros.algual, New TValue(_Cols.Pendiente))
+            oData_Delete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oData_Delete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oData_Delete.Where(New TField("Pendiente_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pendiente))
 
             If oData_Delete.Execute Then
                 Dim oData As New TInsert(_Transaccion.Conexion)
@@ -352,11 +352,11 @@ Public Class TFacturaPendiente
 
             oQuery.Selected(New TMax(New TField("A", "Detalle_Id"), "Maximo"))
             oQuery.From(New TFrom("Factura_Detalle_Pendiente_Entrega_Lote", "A", True))
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.algual, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_id"), OperadoresFiltros.algual, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             ' Detalle_Id continues after the invoice's current maximum. For example, an existing
             ' max of 3 makes the new lots 4, 5 and so on. An empty result or a failed query starts
@@ -477,11 +477,11 @@ Public Class TFacturaPendiente
 
             oQuery.Selected(New TMax(New TField("A", "Detalle_Id"), "Maximo"))
             oQuery.From(New TFrom(pTabla, "A", True))
-            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.algual, New TValue(_Cols.TipoDoc_id))
-            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(_Cols.Caja_Id))
-            oQuery.Where(New TField("A", "Factura_id"), OperadoresFiltros.algual, New TValue(_Cols.Factura_Id))
+            oQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oQuery.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oQuery.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oQuery.Where(New TField("A", "Factura_id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
 
             If oQuery.Open Then
                 If IsDBNull(oQuery.Data.Rows(0)("Maximo")) Then
@@ -589,11 +589,11 @@ Public Class TFacturaPendiente
             oData.Selected(New TField("A", "Emp_Id"))
             oData.From(New TFrom("Ticket_Encabezado", "A", True))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.algual, New TValue(_Cols.TipoDoc_id))
-            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(_Cols.Caja_Id))
-            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(pFactura_id))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
 
 
             If oData.Open Then
@@ -603,11 +603,11 @@ Public Class TFacturaPendiente
                     oData.Selected(New TField("A", "Emp_Id"))
                     oData.From(New TFrom("Factura_Encabezado", "A", True))
 
-                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-                    oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.algual, New TValue(_Cols.TipoDoc_id))
-                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-                    oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(_Cols.Caja_Id))
-                    oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(pFactura_id))
+                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                    oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+                    oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pFactura_id))
 
 
                     If oData.Open Then
@@ -664,17 +664,17 @@ Public Class TFacturaPendiente
             oData.From(New TFrom("Cliente", "C", True))
             oData.From(New TFrom("Bodega", "B", True))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(pParam.Empresa))
-            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._in, New TConjunto(Estados_Factura_Afectan))
-            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(pParam.Sucursal))
-            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(pParam.Caja))
-            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(pParam.Id))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(Estados_Factura_Afectan))
+            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
+            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
+            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pParam.Id))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("C", "Emp_Id"))
-            oData.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.algual, New TField("C", "Cliente_Id"))
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("B", "Emp_Id"))
-            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TField("B", "Suc_Id"))
-            oData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.algual, New TField("B", "Bodega_Id"))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            oData.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            oData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
             If oData.Open Then
                 If oData.RowCount > 0 Then
@@ -696,17 +696,17 @@ Public Class TFacturaPendiente
                     oData.From(New TFrom("Cliente", "C", True))
                     oData.From(New TFrom("Bodega", "B", True))
 
-                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(pParam.Empresa))
-                    oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._in, New TConjunto(Estados_Factura_Afectan))
-                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(pParam.Sucursal))
-                    oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(pParam.Caja))
-                    oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(pParam.Id))
+                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                    oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(Estados_Factura_Afectan))
+                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
+                    oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(pParam.Caja))
+                    oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(pParam.Id))
 
-                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("C", "Emp_Id"))
-                    oData.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.algual, New TField("C", "Cliente_Id"))
-                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("B", "Emp_Id"))
-                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TField("B", "Suc_Id"))
-                    oData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.algual, New TField("B", "Bodega_Id"))
+                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                    oData.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
+                    oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                    oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+                    oData.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
 
                     ' The table named "Adicionales" is returned even when empty. If this second
@@ -765,14 +765,14 @@ Public Class TFacturaPendiente
             oData.From(New TFrom("Factura_Detalle_Pendiente_Entrega_Lote", "A", True))
             oData.From(New TFrom("Articulo", "B", True))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TValue(Param.Empresa))
-            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._in, New TConjunto(Estados_Factura_Afectan))
-            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.algual, New TValue(Param.Sucursal))
-            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.algual, New TValue(Param.Caja))
-            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.algual, New TValue(Param.Id))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            oData.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(Estados_Factura_Afectan))
+            oData.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            oData.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Param.Caja))
+            oData.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
-            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.algual, New TField("B", "Emp_Id"))
-            oData.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.algual, New TField("B", "Articulo_Id"))
+            oData.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            oData.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             If oData.Open Then
                 Me._Eof = False
@@ -817,13 +817,13 @@ Public Class TFacturaPendiente
 
             oData.SetValue("Detalle_Entregado", pExp)
 
-            oData.Where(New TField("Emp_Id"), OperadoresFiltros.algual, New TValue(_Cols.Emp_Id))
-            oData.Where(New TField("TipoDoc_Id"), OperadoresFiltros.algual, New TValue(_Cols.TipoDoc_id))
-            oData.Where(New TField("Suc_Id"), OperadoresFiltros.algual, New TValue(_Cols.Suc_Id))
-            oData.Where(New TField("Caja_Id"), OperadoresFiltros.algual, New TValue(_Cols.Caja_Id))
-            oData.Where(New TField("Factura_Id"), OperadoresFiltros.algual, New TValue(_Cols.Factura_Id))
-            oData.Where(New TField("Detalle_Id"), OperadoresFiltros.noIgual, New TValue(0))
-            oData.Where(New TField("Articulo_Id"), OperadoresFiltros.algual, New TValue(pArticulo_Id))
+            oData.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            oData.Where(New TField("TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoDoc_id))
+            oData.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            oData.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Caja_Id))
+            oData.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Factura_Id))
+            oData.Where(New TField("Detalle_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            oData.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             If Not oData.Execute Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, oData.MSG_Error, "Actualizo Saldo")

@@ -345,8 +345,8 @@ Public Class TGuiaClienteEncabezado
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             If Param.Filtrar_x_Fecha Then
-                Qry.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-                Qry.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+                Qry.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                Qry.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
             End If
             ' A zero guide or client means no filter on that column.
             If Param.Guia > 0 Then
@@ -435,8 +435,8 @@ Public Class TGuiaClienteEncabezado
                 .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
                 .Where(New TField("B", "Prefactura_Cliente_Ruta"), OperadoresFiltros.Igual, New TValue(Param.ClienteRuta))
                 If Param.Filtrar_x_Fecha Then
-                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 End If
                 ' This first saldo filter works on the local document balance.
                 ' VerificaDocumentosCxC later filters again on the receivables balance.
@@ -486,8 +486,8 @@ Public Class TGuiaClienteEncabezado
                 .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
                 .Where(New TField("B", "Prefactura_Cliente_Ruta"), OperadoresFiltros.Igual, New TValue(Param.ClienteRuta))
                 If Param.Filtrar_x_Fecha Then
-                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                    .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
                 End If
                 If Param.IncluirSinSaldo = False Then
                     .Where(New TField("A", "Factura_Saldo"), OperadoresFiltros.Mayor, New TValue(0))

@@ -67,7 +67,7 @@ Public Class TInvDespachoTiempo
         Try
             ' All five keys must match so that each timing row lines up with the header of its own
             ' sub-order.
-            Dim mJoinSql As TJoin = New TJoin(TTipoJoin.LeftJoin, "Inv_Despacho_Encabezado", "DE", True)
+            Dim mJoinSql As TJoin = New TJoin(TTipoJoin.Left, "Inv_Despacho_Encabezado", "DE", True)
             mJoinSql.Where(New TField("DE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             mJoinSql.Where(New TField("DE", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "CEDI_Id"))
             mJoinSql.Where(New TField("DE", "SubPedido_Id"), OperadoresFiltros.Igual, New TField("A", "SubPedido_Id"))

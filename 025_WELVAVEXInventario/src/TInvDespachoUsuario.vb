@@ -118,12 +118,12 @@ Public Class TInvDespachoUsuario
 
             ' Inner join, so a user appears only when at least one pending header names them in
             ' Desp_Usuario_Conteo.
-            Dim JCT As New TJoin(TTipoJoin.InnerJoin, CT, "D")
+            Dim JCT As New TJoin(TTipoJoin.Inner, CT, "D")
             JCT.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             JCT.Where(New TField("D", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "CEDI_Id"))
             JCT.Where(New TField("D", "Desp_Usuario_Conteo"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
-            Dim JDE As New TJoin(TTipoJoin.LeftJoin, "Inv_Despacho_Encabezado", "DE", True)
+            Dim JDE As New TJoin(TTipoJoin.Left, "Inv_Despacho_Encabezado", "DE", True)
             JDE.Where(New TField("DE", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             JDE.Where(New TField("DE", "CEDI_Id"), OperadoresFiltros.Igual, New TField("E", "CEDI_Id"))
             JDE.Where(New TField("DE", "Pedido_Id"), OperadoresFiltros.Igual, New TField("E", "Pedido_Id"))
@@ -146,15 +146,15 @@ Public Class TInvDespachoUsuario
             ' Keeps, for each user, the timing row with the highest Consecutivo.
             CT2.Where(New TField("E", "Consecutivo"), OperadoresFiltros.Igual, New TField("(Select Max(T.Consecutivo) From Inv_Despacho_Tiempo T Where T.Emp_Id = E.Emp_Id And T.CEDI_Id = E.CEDI_Id And T.Detalle_Usuario_Id = E.Detalle_Usuario_Id)"))
             ' Top 100 Percent lets this ordering stay inside the subquery.
-            CT2.OrdenBy(New TField("E", "Consecutivo"), TipoOrden.Desc)
+            CT2.OrdenBy(New TField("E", "Consecutivo"), TipoOrden.Descendente)
 
             ' Inner join, so users with no matching timing row are also left out.
-            Dim JCT2 As New TJoin(TTipoJoin.InnerJoin, CT2, "F")
+            Dim JCT2 As New TJoin(TTipoJoin.Inner, CT2, "F")
             JCT2.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             JCT2.Where(New TField("F", "CEDI_Id"), OperadoresFiltros.Igual, New TField("A", "CEDI_Id"))
             JCT2.Where(New TField("F", "Detalle_Usuario_Id"), OperadoresFiltros.Igual, New TField("D", "Desp_Usuario_Conteo"))
 
-            Dim JU As New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "B", True)
+            Dim JU As New TJoin(TTipoJoin.Left, "Seg_Usuario", "B", True)
             JU.Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
             Dim CT3 As New TQuery(_Transaccion.Conexion)
@@ -188,7 +188,7 @@ Public Class TInvDespachoUsuario
             CT3.GroupBy("F", "Pedido_Id")
             CT3.GroupBy("F", "SubPedido_Id")
             ' The least-loaded user comes first.
-            CT3.OrdenBy(New TField("", "Ordenes_Pendientes"), TipoOrden.Asc)
+            CT3.OrdenBy(New TField("", "Ordenes_Pendientes"), TipoOrden.Ascendente)
 
             If CT3.Open AndAlso CT3.RowCount > 0 Then
                 Return (From A In CT3.Data.Rows Select New TRegInvDespUsuario With {.Emp_Id = CType(A("Emp_Id"), Integer), .Usuario_Id = CType(A("Usuario_Id"), Integer), .CEDI_Id = CType(A("CEDI_Id"), Integer), .Nombre = CType(A("Usuario_Nombre"), String), .Cant_Ordenes_Pend = CType(A("Ordenes_Pendientes"), Integer), .Cant_Lineas_Pend = CType(A("Lineas"), Integer), .Cant_Items_Pend = CType(A("Cantidad"), Integer), .Pedido_Actual = CType(A("Pedido_Actual"), Integer), .SubPedido_Actual = CType(A("SubPedido_Actual"), Integer), .Estado_Tiempo_Actual = CType(A("Estado_Tiempo_Actual"), String)}).ToList

@@ -92,32 +92,32 @@ Public Class TInvEnvioEmpaque
             cas.AddWhen(New TValue("2"), New TValue("Corrugado"))
             cas.AddWhen(New TValue("3"), New TValue("Hielera"))
 
-            Dim join1 As New TJoin(TTipoJoin.LeftJoin, "Inv_Envio_Empaque_Detalle", "IEED", True)
+            Dim join1 As New TJoin(TTipoJoin.Left, "Inv_Envio_Empaque_Detalle", "IEED", True)
             With join1
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Emp_Id"))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Suc_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "CEDI_Destino_Id"))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Bodega_Destino_Id"))
                 .Where(New TField("IEEE", "Envio_Id"), _
-                      OperadoresFiltros.opIgual, _
+                      OperadoresFiltros.Igual, _
                       New TField("IEED", "Envio_Id"))
             End With
 
-            Dim join2 As New TJoin(TTipoJoin.LeftJoin, "Inv_Empaque", "IE", True)
+            Dim join2 As New TJoin(TTipoJoin.Left, "Inv_Empaque", "IE", True)
             With join2
                 .Where(New TField("IEED", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Emp_Id"))
                 .Where(New TField("IEED", "Empaque_Codigo"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Empaque_Codigo"))
             End With
 
@@ -136,13 +136,13 @@ Public Class TInvEnvioEmpaque
                 .From(join2)
 
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Emp_Id))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                        OperadoresFiltros.opIgual, _
+                        OperadoresFiltros.Igual, _
                        New TValue(_Cols.Suc_Id))
                 .Where(New TField("IEEE", "Envio_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Envio_Id))
 
                 ' The codes are written as one string separated by ',' without outer quotes. A new
@@ -150,7 +150,7 @@ Public Class TInvEnvioEmpaque
                 ' (AP) shipments load on the branch side, so a received one returns "No hay
                 ' datos".
                 .Where(New TField("IEEE", "Envio_Estado"), _
-                        OperadoresFiltros.opIn, _
+                        OperadoresFiltros.En, _
                        New TConjuntoString("GU','AP"))
 
                 If .Open Then
@@ -185,15 +185,15 @@ Public Class TInvEnvioEmpaque
 
     Public Overrides Function List(pParam As ParamFilter) As Boolean
         Try
-            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With Join1
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Emp_Id"))
                 ' The destination CEDI is looked up in Sucursal by its Suc_Id, so the "CEDI"
                 ' column shows the destination's name, not the sender's.
                 .Where(New TField("IEEE", "Cedi_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Suc_Id"))
             End With
 
@@ -206,24 +206,24 @@ Public Class TInvEnvioEmpaque
                 .From(New TFrom("Inv_Envio_Empaque_Encabezado", "IEEE", True))
                 .From(Join1)
 
-                .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pParam.Empresa))
-                .Where(New TField("IEEE", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(pParam.Sucursal))
-                .Where(New TField("IEEE", "Envio_Fecha_Crea"), OperadoresFiltros.opMayorIgualQue, New TValue(pParam.FechaDesde))
+                .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                .Where(New TField("IEEE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
+                .Where(New TField("IEEE", "Envio_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
                 ' The end date is made exclusive as the next day at midnight, so every time on the
                 ' last day counts. Example: FechaHasta of the 10th gives Envio_Fecha_Crea < the
                 ' 11th at 00:00. A FechaHasta that carries a time of day shifts the window by that
                 ' much.
-                .Where(New TField("IEEE", "Envio_Fecha_Crea"), OperadoresFiltros.opMenorQue, New TValue(pParam.FechaHasta.AddDays(1)))
+                .Where(New TField("IEEE", "Envio_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(pParam.FechaHasta.AddDays(1)))
 
                 ' "TO" stands for all states. Any other value is compared as a single state code.
                 If pParam.Estado <> "TO" Then
-                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.opIgual, New TValue(pParam.Estado))
+                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
                 Else
-                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.opIn, New TConjuntoString("GU','AP"))
+                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.En, New TConjuntoString("GU','AP"))
                 End If
                 
-                .OrdenBy(New TField("IEEE", "Envio_Fecha_Crea"), TipoOrden.ASC)
-                .OrdenBy(New TField("IEEE", "Envio_Id"), TipoOrden.ASC)
+                .OrdenBy(New TField("IEEE", "Envio_Fecha_Crea"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("IEEE", "Envio_Id"), TipoOrden.Ascendente)
 
                 If .Open Then
                     ' An empty list still returns True. _Eof tells the caller whether any rows
@@ -263,8 +263,8 @@ Public Class TInvEnvioEmpaque
         With Query
             .Selected(New TMax(New TField("IEEE", "Envio_Id"), "Maximo"))
             .From(New TFrom("Inv_Envio_Empaque_Encabezado", "IEEE", True))
-            .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            .Where(New TField("IEEE", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+            .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            .Where(New TField("IEEE", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
             If .Open Then
                 ' MAX over no rows yields NULL, so a branch's first shipment gets number 1.
@@ -334,14 +334,14 @@ Public Class TInvEnvioEmpaque
             cas.AddWhen(New TValue("AP"), New TValue("POR RECIBIR"))
             cas.AddWhen(New TValue("RE"), New TValue("RECIBIDO"))
 
-            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With Join1
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Emp_Id"))
                 ' This list joins on the sending branch, so "Sucursal" names the origin.
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Suc_Id"))
             End With
           
@@ -357,23 +357,23 @@ Public Class TInvEnvioEmpaque
                 .From(New TFrom("Inv_Envio_Empaque_Encabezado", "IEEE", True))
                 .From(Join1)
 
-                .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(pParam.Empresa))
-                .Where(New TField("IEEE", "CEDI_Destino_Id"), OperadoresFiltros.opIgual, New TValue(pParam.CEDI))
-                .Where(New TField("IEEE", "Envio_Fecha_Aplica"), OperadoresFiltros.opMayorIgualQue, New TValue(pParam.FechaDesde))
+                .Where(New TField("IEEE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                .Where(New TField("IEEE", "CEDI_Destino_Id"), OperadoresFiltros.Igual, New TValue(pParam.CEDI))
+                .Where(New TField("IEEE", "Envio_Fecha_Aplica"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
                 ' The same inclusive last day applies here, but on Envio_Fecha_Aplica. Shipments
                 ' never applied have no apply date and are left out.
-                .Where(New TField("IEEE", "Envio_Fecha_Aplica"), OperadoresFiltros.opMenorQue, New TValue(pParam.FechaHasta.AddDays(1)))
+                .Where(New TField("IEEE", "Envio_Fecha_Aplica"), OperadoresFiltros.Menor, New TValue(pParam.FechaHasta.AddDays(1)))
                 
                 If pParam.Estado <> "TO" Then
-                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.opIgual, New TValue(pParam.Estado))
+                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
                 Else
                     ' The CEDI side sees only applied (AP) and received (RE) shipments, never
                     ' drafts still saved at the branch.
-                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.opIn, New TConjuntoString("AP','RE"))
+                    .Where(New TField("IEEE", "Envio_Estado"), OperadoresFiltros.En, New TConjuntoString("AP','RE"))
                 End If
                 
-                .OrdenBy(New TField("IEEE", "Envio_Fecha_Aplica"), TipoOrden.ASC)
-                .OrdenBy(New TField("IEEE", "Envio_Id"), TipoOrden.ASC)
+                .OrdenBy(New TField("IEEE", "Envio_Fecha_Aplica"), TipoOrden.Ascendente)
+                .OrdenBy(New TField("IEEE", "Envio_Id"), TipoOrden.Ascendente)
 
                 If .Open Then
                     _Eof = .RowCount <= 0
@@ -407,57 +407,57 @@ Public Class TInvEnvioEmpaque
             cas.AddWhen(New TValue("2"), New TValue("Corrugado"))
             cas.AddWhen(New TValue("3"), New TValue("Hielera"))
 
-            Dim join1 As New TJoin(TTipoJoin.LeftJoin, "Inv_Envio_Empaque_Detalle", "IEED", True)
+            Dim join1 As New TJoin(TTipoJoin.Left, "Inv_Envio_Empaque_Detalle", "IEED", True)
             With join1
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Emp_Id"))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Suc_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "CEDI_Destino_Id"))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Bodega_Destino_Id"))
                 .Where(New TField("IEEE", "Envio_Id"), _
-                      OperadoresFiltros.opIgual, _
+                      OperadoresFiltros.Igual, _
                       New TField("IEED", "Envio_Id"))
             End With
 
-            Dim join2 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim join2 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With join2
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Emp_Id"))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Suc_Id"))
 
             End With
 
-            Dim join3 As New TJoin(TTipoJoin.LeftJoin, "Bodega", "B", True)
+            Dim join3 As New TJoin(TTipoJoin.Left, "Bodega", "B", True)
             With join3
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("B", "Emp_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("B", "Suc_Id"))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                      OperadoresFiltros.opIgual, _
+                      OperadoresFiltros.Igual, _
                       New TField("B", "Bodega_Id"))
 
             End With
 
-            Dim join4 As New TJoin(TTipoJoin.LeftJoin, "Inv_Empaque", "IE", True)
+            Dim join4 As New TJoin(TTipoJoin.Left, "Inv_Empaque", "IE", True)
             With join4
                 .Where(New TField("IEED", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Emp_Id"))
                 .Where(New TField("IEED", "Empaque_Codigo"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Empaque_Codigo"))
             End With
 
@@ -480,25 +480,25 @@ Public Class TInvEnvioEmpaque
                 .From(join4)
 
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Emp_Id))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                        OperadoresFiltros.opIgual, _
+                        OperadoresFiltros.Igual, _
                        New TValue(_Cols.Suc_Id))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.CEDI_Destino_Id))
 
                 ' Shipments with Bodega_Destino_Id 0 are left out of the reception view.
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                      OperadoresFiltros.opDistinto, _
+                      OperadoresFiltros.Diferente, _
                      New TValue(0))
 
                 .Where(New TField("IEEE", "Envio_Id"), _
-                    OperadoresFiltros.opIgual, _
+                    OperadoresFiltros.Igual, _
                     New TValue(_Cols.Envio_Id))
                 .Where(New TField("IEEE", "Envio_Estado"), _
-                        OperadoresFiltros.opIn, _
+                        OperadoresFiltros.En, _
                        New TConjuntoString("AP','RE"))
 
 
@@ -623,68 +623,68 @@ Public Class TInvEnvioEmpaque
             Dim cas3 As New TCase(New TField("IEED", "Empaque_Recibido"), New TValue("Faltante"), "Recibido")
             cas3.AddWhen(New TValue(1), New TValue("Recibido"))
 
-            Dim join1 As New TJoin(TTipoJoin.LeftJoin, "Inv_Envio_Empaque_Detalle", "IEED", True)
+            Dim join1 As New TJoin(TTipoJoin.Left, "Inv_Envio_Empaque_Detalle", "IEED", True)
             With join1
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Emp_Id"))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Suc_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "CEDI_Destino_Id"))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Bodega_Destino_Id"))
                 .Where(New TField("IEEE", "Envio_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IEED", "Envio_Id"))
             End With
 
-            Dim join2 As New TJoin(TTipoJoin.LeftJoin, "INV_Empaque", "IE", True)
+            Dim join2 As New TJoin(TTipoJoin.Left, "INV_Empaque", "IE", True)
             With join2
                 .Where(New TField("IEED", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Emp_Id"))
                 .Where(New TField("IEED", "Empaque_Codigo"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("IE", "Empaque_Codigo"))
             End With
 
-            Dim join3 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+            Dim join3 As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
             With join3
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Emp_Id"))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("S", "Suc_Id"))
             End With
 
             ' Sucursal is joined twice: S by the sending branch and C by the destination CEDI, so
             ' both names print on one row.
-            Dim join4 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "C", True)
+            Dim join4 As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
             With join4
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("C", "Emp_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("C", "Suc_Id"))
             End With
 
 
-            Dim join5 As New TJoin(TTipoJoin.LeftJoin, "Bodega", "B", True)
+            Dim join5 As New TJoin(TTipoJoin.Left, "Bodega", "B", True)
             With join5
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("B", "Emp_Id"))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("B", "Suc_Id"))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TField("B", "Bodega_Id"))
             End With
 
@@ -710,19 +710,19 @@ Public Class TInvEnvioEmpaque
                 .From(join5)
 
                 .Where(New TField("IEEE", "Emp_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Emp_Id))
                 .Where(New TField("IEEE", "Suc_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Suc_Id))
                 .Where(New TField("IEEE", "CEDI_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.CEDI_Destino_Id))
                 .Where(New TField("IEEE", "Bodega_Destino_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Bodega_Destino_Id))
                 .Where(New TField("IEEE", "Envio_Id"), _
-                       OperadoresFiltros.opIgual, _
+                       OperadoresFiltros.Igual, _
                        New TValue(_Cols.Envio_Id))
 
                 If .Open Then
@@ -832,15 +832,15 @@ Public Class TInvEnvioEmpaque
                 Dim zDel As New TDelete(_Transaccion.Conexion)
                 With zDel
                     .Table = "Inv_Envio_Empaque_Detalle"
-                    .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                    .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                    .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                     ' Rows are matched on the previous destination (CEDI_Destino_Anterior,
                     ' Bodega_Destino_Anterior), not the current one. The destination is part of
                     ' the key and may have been edited. The caller must fill both previous values,
                     ' even when the destination did not change, or no detail rows match.
-                    .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CEDI_Destino_Anterior))
-                    .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Destino_Anterior))
-                    .Where(New TField("Envio_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Envio_Id))
+                    .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Destino_Anterior))
+                    .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Destino_Anterior))
+                    .Where(New TField("Envio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Envio_Id))
 
                     If Not .Execute Then Throw New Exception(.MSG_Error)
                 End With
@@ -867,15 +867,15 @@ Public Class TInvEnvioEmpaque
 
                 .SetValue("Envio_Fec_Actualizacion", New TField("", "GetDate()"))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
                 ' The header is found by its previous destination and then moved to the new one by
                 ' the SetValue calls above. This lets an edit change CEDI or bodega in place. For
                 ' Aplicar_Envio_CEDI and Aplicar_Recepcion_CEDI, the previous values must equal
                 ' the current ones or no header row matches.
-                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CEDI_Destino_Anterior))
-                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Destino_Anterior))
-                .Where(New TField("Envio_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Envio_Id))
+                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Destino_Anterior))
+                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Destino_Anterior))
+                .Where(New TField("Envio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Envio_Id))
 
                 If .Execute Then
                     Return True
@@ -901,11 +901,11 @@ Public Class TInvEnvioEmpaque
 
             With _Del
                 .Table = "Inv_Envio_Empaque_Detalle"
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.CEDI_Destino_Anterior))
-                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Bodega_Destino_Anterior))
-                .Where(New TField("Envio_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Envio_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Destino_Anterior))
+                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Destino_Anterior))
+                .Where(New TField("Envio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Envio_Id))
 
                 If .Execute Then
                     If Not Insertar_Detalle() Then Throw New Exception(_MsgError)
@@ -940,12 +940,12 @@ Public Class TInvEnvioEmpaque
             With _Mod
                 .Table = "Inv_Envio_Empaque_Detalle"
                 .SetValue("Empaque_Recibido", New TValue(pRecibido))
-                .Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(pEmp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(pSuc_Id))
-                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.opIgual, New TValue(pCEDI_Destino_Id))
-                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.opIgual, New TValue(pBodega_Destino_Id))
-                .Where(New TField("Envio_Id"), OperadoresFiltros.opIgual, New TValue(pEnvio_Id))
-                .Where(New TField("Empaque_Codigo"), OperadoresFiltros.opIgual, New TValue(pEmpaque_Codigo))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("CEDI_Destino_Id"), OperadoresFiltros.Igual, New TValue(pCEDI_Destino_Id))
+                .Where(New TField("Bodega_Destino_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Destino_Id))
+                .Where(New TField("Envio_Id"), OperadoresFiltros.Igual, New TValue(pEnvio_Id))
+                .Where(New TField("Empaque_Codigo"), OperadoresFiltros.Igual, New TValue(pEmpaque_Codigo))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)

@@ -184,7 +184,7 @@ Public Class TMotivoSalidaReserva
             If Param.TipoFiltro = TParam.Codigo Then
                 QSel.Where(New TField("A", "Motivo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                QSel.Where(New TField("A", "Motivo_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                QSel.Where(New TField("A", "Motivo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Activos Then
                 ' Active reasons are those with Motivo_Activo equal to 1.
                 QSel.Where(New TField("A", "Motivo_Activo"), OperadoresFiltros.Igual, New TValue(1))
@@ -231,7 +231,7 @@ Public Class TMotivoSalidaReserva
             If Param.TipoFiltro = TParam.Codigo Then
                 QSel.Where(New TField("A", "Motivo_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                QSel.Where(New TField("A", "Motivo_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                QSel.Where(New TField("A", "Motivo_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Activos Then
                 QSel.Where(New TField("A", "Motivo_Activo"), OperadoresFiltros.Igual, New TValue(1))
             End If

@@ -285,7 +285,7 @@ Public Class TMov_Inventario_Detalle
     Public Function Lista_Movimiento_Orden_SubOrden_Detalle(pEmpresa As Integer, pCallCenter As Integer, pOrden_Id As Long) As List(Of TRegMov_Inventario_Detalle)
         Try
             ' Joins from the order (A) to its sub-orders (B) on company, CC_ID and order.
-            Dim JTmpSubOrden As New TJoin(TTipoJoin.INNER_JOIN, "Exp_Suborden_Encabezado_Par", "B", True)
+            Dim JTmpSubOrden As New TJoin(TTipoJoin.Inner, "Exp_Suborden_Encabezado_Par", "B", True)
             With JTmpSubOrden
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -297,7 +297,7 @@ Public Class TMov_Inventario_Detalle
             ' A sub-order points to its movement through Suborden_Mov_Bodega and Suborden_Mov_Id,
             ' which match the header's Bodega_Id and Mov_Id. Because this is an inner join,
             ' sub-orders without a movement header drop out.
-            Dim JTmpMovEncabezado As New TJoin(TTipoJoin.INNER_JOIN, "Mov_Inventario_Encabezado", "C", True)
+            Dim JTmpMovEncabezado As New TJoin(TTipoJoin.Inner, "Mov_Inventario_Encabezado", "C", True)
             With JTmpMovEncabezado
 
 
@@ -310,7 +310,7 @@ Public Class TMov_Inventario_Detalle
 
             ' The header is joined only to reach the detail key. Every column returned comes from
             ' D.
-            Dim JTmpMovDetalle As New TJoin(TTipoJoin.INNER_JOIN, "Mov_Inventario_Detalle", "D", True)
+            Dim JTmpMovDetalle As New TJoin(TTipoJoin.Inner, "Mov_Inventario_Detalle", "D", True)
             With JTmpMovDetalle
 
 

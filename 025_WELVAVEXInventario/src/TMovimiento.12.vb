@@ -50,9 +50,9 @@ Partial Public Class TMovimiento
 
 
             'Obteniendo el código del artículo equivalente
-            Dim jAExV As New TJoin(TTipoJoin.Join, "Articulo_Equivalente", "B", True)
-            jAExV.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-            jAExV.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+            Dim jAExV As New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "B", True)
+            jAExV.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            jAExV.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             With New TUpdate(_Transaccion.Conexion)
                 .Table = strTablaWork
                 ' Replaces an equivalent code with its main article, keeping the code as read in
@@ -67,7 +67,7 @@ Partial Public Class TMovimiento
                 ' Each check only touches rows whose MsgError is still empty. A row therefore
                 ' keeps only the first error found, and the order of the checks decides which
                 ' message the row reports.
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -75,9 +75,9 @@ Partial Public Class TMovimiento
             End With
 
             'Validando si el artículo existe
-            Dim jA As New TJoin(TTipoJoin.JoinLeft, "Articulo", "B", True)
-            jA.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-            jA.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+            Dim jA As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
+            jA.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            jA.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             With New TUpdate(_Transaccion.Conexion)
                 .Table = strTablaWork
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "),
@@ -87,10 +87,10 @@ Partial Public Class TMovimiento
 
                 .From(New TFrom(strTablaWork, "A", True))
                 .From(jA)
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                 ' With the left join, a null B.Emp_Id means there is no Articulo row for that
                 ' company and code.
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIs, New TValue("NULL"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -116,8 +116,8 @@ Partial Public Class TMovimiento
 
                 .From(New TFrom(strTablaWork, "A", True))
                 .From(New TFrom(SubSelect, "TMP"))
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("TMP", "Articulo_Id"))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("TMP", "Articulo_Id"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -125,11 +125,11 @@ Partial Public Class TMovimiento
             End With
 
             'Validando si el artículo es servicio externo
-            Dim jAi As New TJoin(TTipoJoin.Join, "Articulo_Info", "B", True)
+            Dim jAi As New TJoin(TTipoJoin.Inner, "Articulo_Info", "B", True)
             ' Inner join: an article without an Articulo_Info row is never flagged as an external
             ' service.
-            jAi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-            jAi.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+            jAi.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            jAi.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             With New TUpdate(_Transaccion.Conexion)
                 .Table = strTablaWork
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "),
@@ -139,8 +139,8 @@ Partial Public Class TMovimiento
 
                 .From(New TFrom(strTablaWork, "A", True))
                 .From(jAi)
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
-                .Where(New TField("Articulo_Servicio_Externo"), OperadoresFiltros.filtroIgual, New TValue(True))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
+                .Where(New TField("Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(True))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -148,10 +148,10 @@ Partial Public Class TMovimiento
             End With
 
             'Validando si el artículo pertenece a la sucursal
-            Dim jAxS As New TJoin(TTipoJoin.JoinLeft, "Articulo_x_Sucursal", "B", True)
-            jAxS.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-            jAxS.Where(New TField("B", "Suc_Id"), OperadoresFiltros.filtroIgual, New TValue(pSuc_Id))
-            jAxS.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+            Dim jAxS As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "B", True)
+            jAxS.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            jAxS.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            jAxS.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             With New TUpdate(_Transaccion.Conexion)
                 .Table = strTablaWork
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "),
@@ -161,10 +161,10 @@ Partial Public Class TMovimiento
 
                 .From(New TFrom(strTablaWork, "A", True))
                 .From(jAxS)
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                 ' A null B.Emp_Id means there is no Articulo_x_Sucursal row for the requested
                 ' branch.
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIs, New TValue("NULL"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -172,11 +172,11 @@ Partial Public Class TMovimiento
             End With
 
             'Validando si el artículo pertenece a la bodega
-            Dim jAxB As New TJoin(TTipoJoin.JoinLeft, "Articulo_x_Bodega", "B", True)
-            jAxB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-            jAxB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.filtroIgual, New TValue(pSuc_Id))
-            jAxB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.filtroIgual, New TValue(pBodega_Id))
-            jAxB.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+            Dim jAxB As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B", True)
+            jAxB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            jAxB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            jAxB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Id))
+            jAxB.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             With New TUpdate(_Transaccion.Conexion)
                 .Table = strTablaWork
                 .SetValue("MsgError", New TConcat(New TValue("En la fila "),
@@ -186,10 +186,10 @@ Partial Public Class TMovimiento
 
                 .From(New TFrom(strTablaWork, "A", True))
                 .From(jAxB)
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
                 ' A null B.Emp_Id means there is no Articulo_x_Bodega row for the requested branch
                 ' and warehouse.
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIs, New TValue("NULL"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -200,7 +200,7 @@ Partial Public Class TMovimiento
                 .Selected(New TField("A", "Articulo_Id", "Articulo"))
                 .Selected(New TField("A", "MsgError", "Descripcion_Error"))
                 .From(New TFrom(strTablaWork, "A", True))
-                .Where(New TField("MsgError"), OperadoresFiltros.filtroNoIgual, New TValue(""))
+                .Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
                 If .Open Then
 
                     ' If any row failed, only the "Errores" table is added and stock is not read.
@@ -221,17 +221,17 @@ Partial Public Class TMovimiento
             ' if rows come back, so an empty list adds neither table.
             If pObtieneExistencia Then
                 'Devolviendo la tabla de existencia
-                Dim jAxBObt As New TJoin(TTipoJoin.JoinLeft, "Articulo_x_Bodega", "B", True)
-                jAxBObt.Where(New TField("B", "Emp_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Emp_Id"))
-                jAxBObt.Where(New TField("B", "Suc_Id"), OperadoresFiltros.filtroIgual, New TValue(pSuc_Id))
-                jAxBObt.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.filtroIgual, New TValue(pBodega_Id))
-                jAxBObt.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.filtroIgual, New TField("A", "Articulo_Id"))
+                Dim jAxBObt As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B", True)
+                jAxBObt.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                jAxBObt.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                jAxBObt.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pBodega_Id))
+                jAxBObt.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 With New TQuery(_Transaccion.Conexion)
                     .Selected(New TField("A", "Articulo_Id"))
                     .Selected(New TField("B", "AxB_Existencia"))
                     .From(New TFrom(strTablaWork, "A", True))
                     .From(jAxBObt)
-                    .Where(New TField("MsgError"), OperadoresFiltros.filtroIgual, New TValue(""))
+                    .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
 
                     If .Open Then
 
@@ -291,10 +291,10 @@ BorrarTablaFisica:
                 .Table = "Mov_Inventario_Encabezado"
                 .SetValue("Mov_Estado_Interfaz", New TValue(pEstado))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Bodega_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Bodega_Id))
-                .Where(New TField("Mov_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Mov_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+                .Where(New TField("Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
 
                 ' The result of Execute is returned directly. On failure, the message is logged
                 ' and kept in _MsgError.
@@ -326,10 +326,10 @@ BorrarTablaFisica:
                 .SetValue("Mov_Total", New TValue(_Cols.Total))
                 .SetValue("Mov_Precio_Total", New TValue(_Cols.Precio_Total))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Suc_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Bodega_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Bodega_Id))
-                .Where(New TField("Mov_Id"), OperadoresFiltros.filtroIgual, New TValue(_Cols.Mov_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Id))
+                .Where(New TField("Mov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Mov_Id))
 
                 If .Execute Then
                     Return True

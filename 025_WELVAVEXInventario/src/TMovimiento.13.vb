@@ -24,7 +24,7 @@ Partial Public Class TMovimiento
 
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(pEmp_Id))
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.igual, New TValue(pSuc_Id))
-            Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.[In], New TConjunto(pArticulos))
+            Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(pArticulos))
 
             If Qry.Open() Then
                 If Qry.RowCount > 0 Then

@@ -324,7 +324,7 @@ Partial Public Class TMovimiento
             vQry.Where(New TField("A", "Mov_Estado"), OperadoresFiltros.Igual,
                       New TValue(_Cols.Estado))
             ' The highest Mov_Id comes first.
-            vQry.OrdenBy("A", "Mov_Id", TipoOrden.DESC)
+            vQry.OrdenBy("A", "Mov_Id", TipoOrden.Descendente)
 
             If vQry.Open() Then
                 If vQry.RowCount > 0 Then

@@ -65,8 +65,8 @@ Partial Public Class TMovimiento
 
             _Sql.Where(New TField("A", "Mov_Tipo_Ajuste"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_Ajuste))
             ' Both date bounds are inclusive.
-            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Mayor_o_Igual_que, New TValue(pFechaDesde))
-            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Menor_o_Igual_que, New TValue(pFechaHasta))
+            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
 
             'Traer datos de la bodega
             _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
@@ -76,7 +76,7 @@ Partial Public Class TMovimiento
             _Sql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
             ' Newest movement first.
-            _Sql.OrdenBy("A", "Mov_Id", TipoOrden.Desc)
+            _Sql.OrdenBy("A", "Mov_Id", TipoOrden.Descendente)
 
             If _Sql.Open Then
                 If _Sql.RowCount > 0 Then
@@ -163,8 +163,8 @@ Partial Public Class TMovimiento
             'A si solo muestra los movimientos dirigidos a la sucursal en la que esta el bodeguero
 
             _Sql.Where(New TField("A", "Mov_Tipo_Ajuste"), OperadoresFiltros.Igual, New TValue(_Cols.Tipo_Ajuste))
-            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Mayor_o_Igual_que, New TValue(pFechaDesde))
-            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Menor_o_Igual_que, New TValue(pFechaHasta))
+            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pFechaDesde))
+            _Sql.Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(pFechaHasta))
 
             _Sql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             ' The join is on the destination branch and warehouse, so Bodega_Nombre is the
@@ -172,7 +172,7 @@ Partial Public Class TMovimiento
             _Sql.Where(New TField("A", "Suc_Destino"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             _Sql.Where(New TField("A", "Bodega_Destino"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
 
-            _Sql.OrdenBy("A", "Mov_Id", TipoOrden.Desc)
+            _Sql.OrdenBy("A", "Mov_Id", TipoOrden.Descendente)
 
             If _Sql.Open Then
                 If _Sql.RowCount > 0 Then

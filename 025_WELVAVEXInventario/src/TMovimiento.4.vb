@@ -306,7 +306,7 @@ Partial Public Class TMovimiento
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("I", "Articulo_Id"))
                 .Where(New TField("B", "Emp_Id"), OperadoresFiltros.igual, New TField("I", "Emp_Id"))
                 .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.igual, New TField("I", "Articulo_Id"))
-                .Where(ExistInit, OperadoresFiltros.menor_que, New TValue(0))
+                .Where(ExistInit, OperadoresFiltros.Menor, New TValue(0))
 
                 If .Open = True Then
                     If .Data.Rows.Count > 0 Then

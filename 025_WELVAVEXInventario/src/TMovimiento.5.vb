@@ -33,7 +33,7 @@ Partial Public Class TMovimiento
 
             SelectParVar.Selected(New TField("Parametro_Valor"))
             SelectParVar.From(New TFrom("Parametro_Generales", True))
-            SelectParVar.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Like, New TField("Nivel"))
+            SelectParVar.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Parecido, New TField("Nivel"))
 
             If selectSuc.Open Then
 

@@ -356,7 +356,7 @@ Partial Public Class TMovimiento
             qExistencias.Where(New TField("A", "Lote_Numero"), OperadoresFiltros.Igual, New TValue(pLoteNumero))
             ' The quantity is negated before the comparison. An outflow of -5 needs a lot balance
             ' of at least 5, while a quantity of +5 passes any balance of -5 or more.
-            qExistencias.Where(New TField("A", "AxL_Existencia"), OperadoresFiltros.Mayor_Igual, New TValue(pCantidad * -1))
+            qExistencias.Where(New TField("A", "AxL_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(pCantidad * -1))
             If qExistencias.Open Then
                 ' A failed query also returns False, so a caller cannot tell a query error from
                 ' missing stock.

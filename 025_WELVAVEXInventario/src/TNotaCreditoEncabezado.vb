@@ -127,8 +127,8 @@ Public Class TNotaCreditoEncabezado
                 .SetValue("Nota_Prorrateo", New TValue(_Cols.Prorrateo))
                 .SetValue("Nota_Numero", New TValue(_Cols.Nota_Numero))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -174,24 +174,24 @@ Public Class TNotaCreditoEncabezado
             With dbCmd
                 .Clear()
                 .Table = "Inv_Nota_Credito_Factura"
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
 
                 .Clear()
                 .Table = "Inv_Nota_Credito_Detalle"
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
 
                 .Clear()
                 .Table = "Inv_Nota_Credito_Encabezado"
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -234,8 +234,8 @@ Public Class TNotaCreditoEncabezado
 
                 .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -311,8 +311,8 @@ Public Class TNotaCreditoEncabezado
 
                 .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
 
                 If .Open Then
                     _Eof = (.RowCount <= 0)
@@ -358,8 +358,8 @@ Public Class TNotaCreditoEncabezado
 
                 .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then
@@ -392,8 +392,8 @@ Public Class TNotaCreditoEncabezado
 
                 .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 If .Open Then
                     If .RowCount > 0 Then
                         Return .Data.Rows(0).Item("Nota_Estado")
@@ -436,21 +436,21 @@ Public Class TNotaCreditoEncabezado
                 .Selected(New TField("A", "Nota_Fecha_Crea"))
                 .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(Param.Empresa))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
 
                 If Param.Proveedor <> 0 Then
-                    .Where(New TField("A", "Prov_Id"), OperadoresFiltros._igual_, New TValue(Param.Proveedor))
+                    .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
                 End If
 
                 If Param.Id <> 0 Then
-                    .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(Param.Id))
+                    .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
 
-                .Where(New TField("A", "Nota_Fecha_Crea"), OperadoresFiltros._mayor_igual, New TValue(Param.FechaDesde))
+                .Where(New TField("A", "Nota_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
                 ' The upper bound is exclusive and one day past FechaHasta, so notes from any time
                 ' on the last day are included. When FechaHasta is the 10th at midnight, the
                 ' filter is Nota_Fecha_Crea < the 11th at 00:00.
-                .Where(New TField("A", "Nota_Fecha_Crea"), OperadoresFiltros._menor_, New TValue(Param.FechaHasta.AddDays(1)))
+                .Where(New TField("A", "Nota_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(Param.FechaHasta.AddDays(1)))
 
 
                 If .Open Then
@@ -504,69 +504,69 @@ Public Class TNotaCreditoEncabezado
 
             Dim MiUnion As New TUnion(_Transaccion.Conexion)
 
-            Dim Join1 As New TJoin(TTipoJoin._Inner_Join_, "Articulo_x_Bodega", "C", True)
+            Dim Join1 As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "C", True)
             With Join1
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 
-                .Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual_, New TField("C", "Suc_Id"))
+                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
-                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
-            Dim Join2 As New TJoin(TTipoJoin._Inner_Join_, "Articulo_x_Sucursal", "D", True)
+            Dim Join2 As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "D", True)
             With Join2
 
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("D", "Emp_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
 
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual_, New TField("D", "Articulo_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
                 ' A Cadena of 0 limits stock and cost to Param.Sucursal. Any other value takes
                 ' every branch of that chain within Param.Empresa.
                 If Param.Cadena = 0 Then
-                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual_, New TValue(Param.Sucursal))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
                 Else
-                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros._in_, New TConjunto("(  SELECT Suc_Id FROM Sucursal  WHERE Emp_ID = " & Param.Empresa & " and Cadena_Id = " & Param.Cadena & " )"))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.En, New TConjunto("(  SELECT Suc_Id FROM Sucursal  WHERE Emp_ID = " & Param.Empresa & " and Cadena_Id = " & Param.Cadena & " )"))
                 End If
 
             End With
 
-            Dim JoinArticulo_Query_Padre1 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "C", True)
+            Dim JoinArticulo_Query_Padre1 As New TJoin(TTipoJoin.Inner, "Articulo", "C", True)
             With JoinArticulo_Query_Padre1
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
                 ' Only articles with a child code that inherits price feed the second union
                 ' branch.
-                .Where(New TField("C", "Articulo_Codigo_Hijo"), OperadoresFiltros._distinto_, New TValue(""))
+                .Where(New TField("C", "Articulo_Codigo_Hijo"), OperadoresFiltros.Diferente, New TValue(""))
 
-                .Where(New TField("C", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros._igual_, New TValue(1))
+                .Where(New TField("C", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
-            Dim Join3 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "A", True)
+            Dim Join3 As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
             With Join3
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual_, New TField("A", "Articulo_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
 
-            Dim JoinArticulo_Query_Hijo2 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "C", True)
+            Dim JoinArticulo_Query_Hijo2 As New TJoin(TTipoJoin.Inner, "Articulo", "C", True)
             With JoinArticulo_Query_Hijo2
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
             ' Single quotes are doubled so Id_String stays one SQL string literal inside the
             ' function call. The function's rows limit the sales lines to the listed documents,
             ' matched on company, branch, bodega and document id.
-            Dim Join4 As New TJoin(TTipoJoin._Inner_Join_, "FN_Tabla_Emp_Suc_Bod_Doc('" & Replace(Param.Id_String, "'", "''") & "')", "SUB", False)
+            Dim Join4 As New TJoin(TTipoJoin.Inner, "FN_Tabla_Emp_Suc_Bod_Doc('" & Replace(Param.Id_String, "'", "''") & "')", "SUB", False)
 
             With Join4
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("SUB", "Emp_ID"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual_, New TField("SUB", "Suc_Id"))
-                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual_, New TField("SUB", "Bod_Id"))
-                .Where(New TField("A", "Boleta_Id"), OperadoresFiltros._igual_, New TField("SUB", "Doc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUB", "Emp_ID"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUB", "Suc_Id"))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("SUB", "Bod_Id"))
+                .Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TField("SUB", "Doc_Id"))
             End With
 
 
@@ -748,72 +748,72 @@ Public Class TNotaCreditoEncabezado
 
             Dim MiUnion As New TUnion(_Transaccion.Conexion)
 
-            Dim Join0 As New TJoin(TTipoJoin._Inner_Join_, "Inv_Nota_Credito_Detalle", "F", True)
+            Dim Join0 As New TJoin(TTipoJoin.Inner, "Inv_Nota_Credito_Detalle", "F", True)
             With Join0
-                .Where(New TField("F", "Emp_Id"), OperadoresFiltros._igual_, New TField("E", "Emp_Id"))
+                .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
 
-                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros._igual_, New TField("E", "Articulo_Id"))
+                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
                 ' The note filter sits in the join. Company matching comes through E.Emp_Id, which
                 ' is why this query selects and groups B.Emp_Id.
-                .Where(New TField("F", "Nota_Id"), OperadoresFiltros._igual_, New TValue(Param.Id))
+                .Where(New TField("F", "Nota_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End With
 
-            Dim Join1 As New TJoin(TTipoJoin._Inner_Join_, "Articulo_x_Bodega", "C", True)
+            Dim Join1 As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "C", True)
             With Join1
-                .Where(New TField("D", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 
-                .Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual_, New TField("C", "Suc_Id"))
+                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
-                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
-            Dim Join2 As New TJoin(TTipoJoin._Inner_Join_, "Articulo_x_Sucursal", "D", True)
+            Dim Join2 As New TJoin(TTipoJoin.Inner, "Articulo_x_Sucursal", "D", True)
             With Join2
 
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("D", "Emp_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
 
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual_, New TField("D", "Articulo_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
                 If Param.Cadena = 0 Then
-                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual_, New TValue(Param.Sucursal))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
                 Else
-                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros._in_, New TConjunto("(  SELECT Suc_Id FROM Sucursal  WHERE Emp_ID = " & Param.Empresa & " and Cadena_Id = " & Param.Cadena & " )"))
+                    .Where(New TField("D", "Suc_Id"), OperadoresFiltros.En, New TConjunto("(  SELECT Suc_Id FROM Sucursal  WHERE Emp_ID = " & Param.Empresa & " and Cadena_Id = " & Param.Cadena & " )"))
                 End If
 
             End With
 
-            Dim JoinArticulo_Query_Padre1 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "C", True)
+            Dim JoinArticulo_Query_Padre1 As New TJoin(TTipoJoin.Inner, "Articulo", "C", True)
             With JoinArticulo_Query_Padre1
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
 
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-                .Where(New TField("C", "Articulo_Codigo_Hijo"), OperadoresFiltros._distinto_, New TValue(""))
+                .Where(New TField("C", "Articulo_Codigo_Hijo"), OperadoresFiltros.Diferente, New TValue(""))
 
-                .Where(New TField("C", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros._igual_, New TValue(1))
+                .Where(New TField("C", "Articulo_Hijo_Hereda_Precio"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
-            Dim Join3 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "A", True)
+            Dim Join3 As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
             With Join3
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual_, New TField("A", "Articulo_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
 
-            Dim JoinArticulo_Query_Hijo2 As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "C", True)
+            Dim JoinArticulo_Query_Hijo2 As New TJoin(TTipoJoin.Inner, "Articulo", "C", True)
             With JoinArticulo_Query_Hijo2
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("C", "Emp_Id"))
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._igual_, New TField("C", "Articulo_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             End With
 
-            Dim Join4 As New TJoin(TTipoJoin._Inner_Join_, "FN_Tabla_Emp_Suc_Bod_Doc('" & Replace(Param.Id_String, "'", "''") & "')", "SUB", False)
+            Dim Join4 As New TJoin(TTipoJoin.Inner, "FN_Tabla_Emp_Suc_Bod_Doc('" & Replace(Param.Id_String, "'", "''") & "')", "SUB", False)
 
             With Join4
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("SUB", "Emp_ID"))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual_, New TField("SUB", "Suc_Id"))
-                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual_, New TField("SUB", "Bod_Id"))
-                .Where(New TField("A", "Boleta_Id"), OperadoresFiltros._igual_, New TField("SUB", "Doc_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUB", "Emp_ID"))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUB", "Suc_Id"))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("SUB", "Bod_Id"))
+                .Where(New TField("A", "Boleta_Id"), OperadoresFiltros.Igual, New TField("SUB", "Doc_Id"))
             End With
 
             With dbUnionQueryArticulo_Padre
@@ -1027,7 +1027,7 @@ Public Class TNotaCreditoEncabezado
 
             .From(New TFrom("Inv_Nota_Credito_Encabezado", "A", True))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
             If .Open Then
                 If IsDBNull(.Data.Rows(0).Item("Maximo")) Then
@@ -1053,8 +1053,8 @@ Public Class TNotaCreditoEncabezado
             Dim dbCmd As New TDelete(_Transaccion.Conexion)
             With dbCmd
                 .Table = "Inv_Nota_Credito_Detalle"
-                .Where(New TField("Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -1127,10 +1127,10 @@ Public Class TNotaCreditoEncabezado
         Try
             Dim Detalle As New List(Of TRegNotaCreditoDetalle)
 
-            Dim JoinArticulo As New TJoin(TTipoJoin._Inner_Join_, "Articulo", "B", True)
+            Dim JoinArticulo As New TJoin(TTipoJoin.Inner, "Articulo", "B", True)
             With JoinArticulo
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros._igual_, New TField("A", "Articulo_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             End With
 
             Dim dbQry As New TQuery(_Transaccion.Conexion)
@@ -1157,8 +1157,8 @@ Public Class TNotaCreditoEncabezado
                 .From(New TFrom("Inv_Nota_Credito_Detalle", "A", True))
                 .From(JoinArticulo)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
                 .OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)
                 If .Open Then
                     Detalle = (From a In .Data.Rows.Cast(Of Object)()
@@ -1200,10 +1200,10 @@ Public Class TNotaCreditoEncabezado
         Try
             Dim DetalleFacturas As New List(Of TRegNotaCreditoFactura)
 
-            Dim JoinSuc As New TJoin(TTipoJoin._Inner_Join_, "Sucursal", "B", True)
+            Dim JoinSuc As New TJoin(TTipoJoin.Inner, "Sucursal", "B", True)
             With JoinSuc
-                .Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual_, New TField("A", "Emp_Id"))
-                .Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual_, New TField("A", "Suc_Id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             End With
 
             Dim dbQry As New TQuery(_Transaccion.Conexion)
@@ -1220,8 +1220,8 @@ Public Class TNotaCreditoEncabezado
                 .From(New TFrom("Inv_Nota_Credito_Factura", "A", True))
                 .From(JoinSuc)
 
-                .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Nota_Id"), OperadoresFiltros._igual_, New TValue(_Cols.Nota_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Nota_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Nota_Id))
 
                 If .Open Then
                     If .Open Then

@@ -397,8 +397,8 @@ Public Class TOrdenCalculo
                 End If
                 ' Both bounds are inclusive. If Calculo_Fecha_Crea stores a time of day, a
                 ' pFechaFinal at midnight leaves out rows created later on that final day.
-                .Where(New TField("A", "Calculo_Fecha_Crea"), OperadoresFiltros.MayorQue_O_IgualQue, New TValue(pFechaInicial))
-                .Where(New TField("A", "Calculo_Fecha_Crea"), OperadoresFiltros.MenorQue_O_IgualQue, New TValue(pFechaFinal))
+                .Where(New TField("A", "Calculo_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pFechaInicial))
+                .Where(New TField("A", "Calculo_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pFechaFinal))
                 .Where(New TField("C", "Emp_Id"), , New TField("A", "Emp_Id"))
                 .Where(New TField("C", "Suc_Id"), , New TField("A", "Suc_Id"))
                 .Where(New TField("C", "Bodega_Id"), , New TValue(pBodega_Id))

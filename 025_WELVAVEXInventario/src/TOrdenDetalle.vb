@@ -232,9 +232,9 @@ Public Class TOrdenDetalle
             Dim vDescuetoMonto As Double = _Cols.Costo_Bruto * _Cols.Porc_Descuento / 100
             Dim vCostoConDescuento As Double = _Cols.Costo_Bruto - vDescuetoMonto
             ' Tax on regular units uses the discounted cost. At 13%, 180 / 100 * 13 = 23.4.
-            Dim vvImpuestoMonto As New TExpOperation(New TValue((_Cols.Costo_Bruto - vDescuetoMonto) / 100), OperacionExp.Multiplicacion, New TField("B", "Impuesto_Porcentaje"), "Detalle_Impuesto_Monto")
+            Dim vvImpuestoMonto As New TExpOperation(New TValue((_Cols.Costo_Bruto - vDescuetoMonto) / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Impuesto_Monto")
             ' Tax on bonus units uses the full gross cost. At 13%, 200 / 100 * 13 = 26.
-            Dim vvImpuestoMontoBon As New TExpOperation(New TValue(_Cols.Costo_Bruto / 100), OperacionExp.Multiplicacion, New TField("B", "Impuesto_Porcentaje"), "Detalle_Impuesto_Monto_Bonifica")
+            Dim vvImpuestoMontoBon As New TExpOperation(New TValue(_Cols.Costo_Bruto / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Impuesto_Monto_Bonifica")
 
             vQuery.Selected(New TValue(0, "Emp_Id"))
             vQuery.Selected(New TValue(0, "Suc_Id"))
@@ -243,7 +243,7 @@ Public Class TOrdenDetalle
             vQuery.Selected(New TValue(0, "Detalle_Id"))
             ' A missing tax id comes back as 0.
             vQuery.Selected(New TIsNull(New TField("B", "Impuesto_Id", "Id"), New TValue(0), "Id"))
-            vQuery.Selected(New TCast(New TValue(vCostoConDescuento), TypeField.Moneda, "Detalle_CostoConDesc"))
+            vQuery.Selected(New TCast(New TValue(vCostoConDescuento), TypeField.Money, "Detalle_CostoConDesc"))
             vQuery.Selected(New TIsNull(New TField("B", "Impuesto_Porcentaje"), New TValue(0), "Detalle_Impuesto_Porc"))
             vQuery.Selected(vvImpuestoMonto)
             vQuery.Selected(vvImpuestoMontoBon)
@@ -251,7 +251,7 @@ Public Class TOrdenDetalle
             vQuery.From(New TFrom("Impuesto_Sucursal", "B", True))
             vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
             ' Rows with tax id 0 are excluded.
-            vQuery.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Distinto, New TValue(0))
+            vQuery.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
             vQuery.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(_Cols.Art_id))
             vQuery.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
             vQuery.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_id))
@@ -318,7 +318,7 @@ Public Class TOrdenDetalle
             .From(New TFrom("Articulo_Equivalente", "A", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
-            .OrdenBy("A", "Articulo_Fec_Actualizacion", TipoOrden.DESC)
+            .OrdenBy("A", "Articulo_Fec_Actualizacion", TipoOrden.Descendente)
 
             If Not .Open Then
                 WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, .MSG_Error, "Obtener_Equivalente")

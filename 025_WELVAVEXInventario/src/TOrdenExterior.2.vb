@@ -49,9 +49,9 @@ Partial Public Class TOrdenExterior
 
             Ls_Sql.From(New WELVAVEX.AccesoDatos.TFrom("Orden_Exterior_Encabezado", "A", True))
 
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Id))
 
             If Ls_Sql.Open() Then
                 ' An empty result is not an error: the method still returns True, with _Eof set
@@ -100,15 +100,15 @@ Partial Public Class TOrdenExterior
             Ls_Sql.From(New WELVAVEX.AccesoDatos.TFrom("Proveedor", "C", True))
 
             ' Company and branch are read from _Cols and must be set by the caller beforehand.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(pEstado))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEstado))
             ' An order whose supplier has no Proveedor row in the same company is not counted.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Prov_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("C", "Prov_id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("C", "Emp_id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Prov_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("C", "Prov_id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("C", "Emp_id"))
 
             ' Sorted by supplier name, ascending.
-            Ls_Sql.OrdenBy("C", "Prov_Nombre", WELVAVEX.AccesoDatos.TipoOrden.Asc)
+            Ls_Sql.OrdenBy("C", "Prov_Nombre", WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 
             If Ls_Sql.Open() Then
                 _Eof = (Ls_Sql.RowCount <= 0)
@@ -178,27 +178,27 @@ Partial Public Class TOrdenExterior
             Ls_Sql.From(New WELVAVEX.AccesoDatos.TFrom("Proveedor", "C", True))
 
             ' Company and branch are read from _Cols and must be set by the caller beforehand.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
             ' A supplier id of 0 lists orders of every supplier; any other value limits the list
             ' to that supplier.
             If pProveedor_Id <> 0 Then
-                Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Prov_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(pProveedor_Id))
+                Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Prov_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pProveedor_Id))
             End If
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(pEstado))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(pEstado))
 
             ' Warehouses are matched on company, branch and warehouse id, while suppliers below
             ' are matched on company and supplier id only. Both joins are written as WHERE
             ' conditions, so an order with no matching warehouse or supplier row is left out.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Bodega_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Bodega_Id"))
 
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Prov_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Prov_Id"))
 
             ' Highest order number first.
-            Ls_Sql.OrdenBy("A", "Orden_Id", WELVAVEX.AccesoDatos.TipoOrden.Desc)
+            Ls_Sql.OrdenBy("A", "Orden_Id", WELVAVEX.AccesoDatos.TipoOrden.Descendente)
 
             If Ls_Sql.Open() Then
                 _Eof = (Ls_Sql.RowCount <= 0)
@@ -270,33 +270,33 @@ Partial Public Class TOrdenExterior
 
             ' Company and branch come from _Cols, not from parameters, so the caller must set
             ' _Cols.Emp_Id and _Cols.Suc_Id before calling.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Suc_Id))
             ' The state "TO" drops the state filter and lists orders in every state; any other
             ' value, empty included, must match Orden_Estado exactly. The state is read from
             ' _Cols.Estado, not passed in, so the caller must set it first.
             If _Cols.Estado <> "TO" Then
-                Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Estado))
+                Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Orden_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Estado))
             End If
 
             ' Both date bounds are inclusive. The creation date goes through TDateTOString with
             ' the YYYY_MM_DD format before it is compared with the Date parameters, so changing
             ' that format changes which rows fall inside the range.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYY_MM_DD), WELVAVEX.AccesoDatos.OperadoresFiltros.opMayorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Inicial))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYY_MM_DD), WELVAVEX.AccesoDatos.OperadoresFiltros.opMenorIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Final))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Inicial))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Orden_Fecha_Crea"), WELVAVEX.AccesoDatos.FormatoFechas.YYYYMMdd), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(pFecha_Final))
 
 
             ' Same warehouse and supplier matching as the state list; orders without a matching
             ' row in either table are left out.
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Bodega_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("B", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Bodega_Id"))
 
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
-            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TField("A", "Prov_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
+            Ls_Sql.Where(New WELVAVEX.AccesoDatos.TField("C", "Prov_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Prov_Id"))
 
             ' Highest order number first.
-            Ls_Sql.OrdenBy("A", "Orden_Id", WELVAVEX.AccesoDatos.TipoOrden.Desc)
+            Ls_Sql.OrdenBy("A", "Orden_Id", WELVAVEX.AccesoDatos.TipoOrden.Descendente)
 
             If Ls_Sql.Open() Then
                 _Eof = (Ls_Sql.RowCount <= 0)

@@ -220,19 +220,19 @@ Partial Public Class TOrdenExterior
 
         ' Tax amount = unit cost / 100 × percentage, e.g. a cost of 250 at 13 gives 2.5 × 13 =
         ' 32.5.
-        Dim cExp As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Multiplicacion, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
+        Dim cExp As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
 
         ' Zero placeholders cast to fixed types so the rows of every article share one schema and
         ' merge cleanly into a single table.
-        cQuery.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Entero, "Emp_Id"))
-        cQuery.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Entero, "Suc_Id"))
-        cQuery.Selected(New TCast(New TValue(0, "Orden_Id"), TypeField.Long, "Orden_Id"))
+        cQuery.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Int, "Emp_Id"))
+        cQuery.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Int, "Suc_Id"))
+        cQuery.Selected(New TCast(New TValue(0, "Orden_Id"), TypeField.Int, "Orden_Id"))
         cQuery.Selected(New TField("A", "Articulo_Id"))
-        cQuery.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Entero, "Detalle_Id"))
+        cQuery.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Int, "Detalle_Id"))
         cQuery.Selected(New TField("B", "Impuesto_Id", "Id"))
-        cQuery.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField.Doble, "Detalle_CostoConDesc"))
+        cQuery.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField.Float, "Detalle_CostoConDesc"))
         cQuery.Selected(New TIsNull(New TField("B", "Impuesto_Porcentaje", "Detalle_Impuesto_Porc"), New TValue(0), "Detalle_Impuesto_Porc"))
-        cQuery.Selected(New TCast(cExp, TypeField.Doble, "Detalle_Impuesto_Monto"))
+        cQuery.Selected(New TCast(cExp, TypeField.Float, "Detalle_Impuesto_Monto"))
 
         cQuery.From(New TFrom("Impuesto_Articulo", "A", True))
 

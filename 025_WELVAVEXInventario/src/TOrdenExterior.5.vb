@@ -42,8 +42,8 @@ Partial Public Class TOrdenExterior
             vSql.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Mayor, New TValue(3))
 
             ' Section, then position, fixes the order in which fragments are appended to the body.
-            vSql.OrdenBy("A", "Email_Seccion", TipoOrden.Asc)
-            vSql.OrdenBy("A", "Email_Posicion", TipoOrden.Asc)
+            vSql.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            vSql.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
 
             If vSql.Open Then
 
@@ -150,8 +150,8 @@ Partial Public Class TOrdenExterior
             vSql.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(4))
             vSql.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Menor, New TValue(4))
 
-            vSql.OrdenBy("A", "Email_Seccion", TipoOrden.Asc)
-            vSql.OrdenBy("A", "Email_Posicion", TipoOrden.Asc)
+            vSql.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            vSql.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
 
             If vSql.Open Then
 

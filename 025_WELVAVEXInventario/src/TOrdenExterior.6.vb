@@ -28,12 +28,12 @@ Partial Public Class TOrdenExterior
             vQuery.Selected(New TField("A", "Email_Html", "Html"))
             vQuery.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             vQuery.From(New TFrom("EsquemaEmail", "A", True))
-            vQuery.Where(New TField("A", "Email_Tipo"), OperadoresFiltros._Igual, New TValue(TTipo_Email.OrdenCompra))
-            vQuery.Where(New TField("A", "Email_Seccion"), OperadoresFiltros._Superior, New TValue(4))
+            vQuery.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Email.OrdenCompra))
+            vQuery.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Mayor, New TValue(4))
             ' The HTML is concatenated in row order, so these two sort keys alone decide the
             ' layout of the mail.
-            vQuery.OrdenBy("A", "Email_Seccion", TipoOrden._Ascendente)
-            vQuery.OrdenBy("A", "Email_Posicion", TipoOrden._Ascendente)
+            vQuery.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            vQuery.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
 
             If vQuery.Open Then
                 If vQuery.RowCount > 0 Then
@@ -213,10 +213,10 @@ Partial Public Class TOrdenExterior
         Try
             ' A left join, so articles without a volume unit still appear; the TIsNull columns
             ' then give "No Aplica", "NA" and 0 instead of nulls.
-            Dim vJoin As New TJoin(TTipoJoin._Left, "Unidad", "U", True)
+            Dim vJoin As New TJoin(TTipoJoin.Left, "Unidad", "U", True)
 
-            vJoin.Where(New TField("U", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_id"))
-            vJoin.Where(New TField("U", "Unidad_Id"), OperadoresFiltros._Igual, New TField("B", "unidad_id_Volumen"))
+            vJoin.Where(New TField("U", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            vJoin.Where(New TField("U", "Unidad_Id"), OperadoresFiltros.Igual, New TField("B", "unidad_id_Volumen"))
             Dim v_isNull As New TIsNull(New TField("U", "Unidad_Nombre"), New TValue("No Aplica"), "Unidad_Volumen")
             Dim v_isNull2 As New TIsNull(New TField("U", "Unidad_Simbolo"), New TValue("NA"), "Simbolo_Unidad_Volumen")
             Dim v_isNull3 As New TIsNull(New TField("U", "Unidad_id"), New TValue(0), "Unidad_Volumen_id")
@@ -275,20 +275,20 @@ Partial Public Class TOrdenExterior
             vQuery.From(New TFrom("Articulo", "B", True))
             vQuery.From(vJoin)
             vQuery.From(New TFrom("Articulo_X_Proveedor", "C", True))
-            vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            vQuery.Where(New TField("A", "Orden_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Orden_Id))
+            vQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            vQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            vQuery.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
             ' B and C are joined through WHERE conditions, so a detail line whose article has no
             ' Articulo_X_Proveedor row for this supplier is left out entirely, and several
             ' matching rows would repeat the line.
-            vQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            vQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            vQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            vQuery.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-            vQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            vQuery.Where(New TField("C", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            vQuery.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            vQuery.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Assumes the "Encabezado" table is already in _Data with at least one row; if it is
             ' missing or empty, the exception is caught and the method returns False.
-            vQuery.Where(New TField("C", "Prov_Id"), OperadoresFiltros._Igual, New TField(CType(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"), String)))
+            vQuery.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField(CType(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id"), String)))
 
             If vQuery.Open Then
 

@@ -167,18 +167,18 @@ Partial Public Class TOrdenLocal
         Dim ExpressionMonto As WELVAVEX.AccesoDatos.TExpOperation = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TValue(pMonto_Unidad / 100), OperacionExp.Mult, New WELVAVEX.AccesoDatos.TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
         ' Constant zero columns give the result the same layout as the order's tax rows, so it can
         ' be merged with them.
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Emp_Id"), TypeField.Entero, "Emp_Id"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Suc_Id"), TypeField.Entero, "Suc_Id"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Orden_Id"), TypeField.Numerico, "Orden_Id"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Emp_Id"), TypeField.Int, "Emp_Id"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Suc_Id"), TypeField.Int, "Suc_Id"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Orden_Id"), TypeField.Float, "Orden_Id"))
         Qry.Selected(New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Detalle_Id"), TypeField.Entero, "Detalle_Id"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Detalle_Id"), TypeField.Int, "Detalle_Id"))
         ' Impuesto_Id is returned as Id, the column used as key and sort order by the merge code.
         Qry.Selected(New WELVAVEX.AccesoDatos.TField("B", "Impuesto_Id", "Id"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Detalle_CostoConDesc"), TypeField.Real, "Detalle_CostoConDesc"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0, "Detalle_CostoConDesc"), TypeField.Float, "Detalle_CostoConDesc"))
 
         Qry.Selected(New WELVAVEX.AccesoDatos.TIsNull(New WELVAVEX.AccesoDatos.TField("B", "Impuesto_Porcentaje", "Detalle_Impuesto_Porc"), New WELVAVEX.AccesoDatos.TValue(0), "Detalle_Impuesto_Porc"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(ExpressionMonto, TypeField.Real, "Detalle_Impuesto_Monto"))
-        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0), TypeField.Real, "Detalle_Impuesto_Monto_Bonifica"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(ExpressionMonto, TypeField.Float, "Detalle_Impuesto_Monto"))
+        Qry.Selected(New WELVAVEX.AccesoDatos.TCast(New WELVAVEX.AccesoDatos.TValue(0), TypeField.Float, "Detalle_Impuesto_Monto_Bonifica"))
 
         Qry.From(New WELVAVEX.AccesoDatos.TFrom("Impuesto_Articulo", "A", True))
         Qry.From(New WELVAVEX.AccesoDatos.TFrom("Impuesto_Sucursal", "B", True))
@@ -277,8 +277,8 @@ Partial Public Class TOrdenLocal
             ' day 1 of month 3 of Y-2.
             Dim Desde As Date = New Date(Now.Year - 2, Now.Month, 1)
 
-            Qry.Selected(New TDatePart(New TField("Fecha_id"), PartOfDate.Monthly, "Mes"))
-            Qry.Selected(New TDatePart(New TField("Fecha_id"), PartOfDate.Yearly, "Ano"))
+            Qry.Selected(New TDatePart(New TField("Fecha_id"), PartOfDate.MM, "Mes"))
+            Qry.Selected(New TDatePart(New TField("Fecha_id"), PartOfDate.YYYY, "Ano"))
             Qry.Selected(New TField("A", "Estadistica_Cantidad_Lineas", "Cantidad"))
             Qry.Selected(New TField("A", "Estadistica_Costo", "Costo"))
 
@@ -287,9 +287,9 @@ Partial Public Class TOrdenLocal
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' Only rows with Bodega_Id of 1 or more are read.
-            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.MayorIgual, New TValue(1))
+            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.MayorOIgual, New TValue(1))
             Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-            Qry.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(Desde))
+            Qry.Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(Desde))
 
 
             ' Clear runs only after a successful open, so the data already loaded stays in place
@@ -325,8 +325,8 @@ Partial Public Class TOrdenLocal
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
             ' Both ends of the date range are included.
-            Qry.Where(New TField("A", "Fecha_id"), OperadoresFiltros.MayorIgual, New TValue(Param.FechaDesde))
-            Qry.Where(New TField("A", "Fecha_id"), OperadoresFiltros.MenorIgual, New TValue(Param.FechaHasta))
+            Qry.Where(New TField("A", "Fecha_id"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            Qry.Where(New TField("A", "Fecha_id"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             If Qry.Open Then
                 _Eof = Qry.RowCount <= 0
@@ -362,9 +362,9 @@ Partial Public Class TOrdenLocal
 
             Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Qry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.MayorIgual, New TValue(1))
+            Qry.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.MayorOIgual, New TValue(1))
             Qry.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
-            Qry.Where(New TField("A", "Periodo_Id"), OperadoresFiltros.MayorIgual, New TValue(Periodo))
+            Qry.Where(New TField("A", "Periodo_Id"), OperadoresFiltros.MayorOIgual, New TValue(Periodo))
 
             If Qry.Open Then
                 _Eof = Qry.RowCount <= 0

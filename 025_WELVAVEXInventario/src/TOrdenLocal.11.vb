@@ -28,8 +28,8 @@ Partial Public Class TOrdenLocal
         Dim Query As TStoreProcedure
         Try
             Query = New TStoreProcedure(_Transaccion.Conexion) With {.ResultData = True, .SpName = "Estadistica_Temporada"}
-            Query.Param(New TValue(pParam.Empresa), TTipoParamSP.Entrada)
-            Query.Param(New TValue(pParam.Articulo), TTipoParamSP.Entrada)
+            Query.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+            Query.Param(New TValue(pParam.Articulo), TTipoParamSP.Input)
 
             If Not Query.Execute() Then
                 Save_Msg(Me, Query.MSG_Error, "Estadistica_Temporada")
@@ -69,43 +69,43 @@ Partial Public Class TOrdenLocal
             QueryDev.Selected(New TField("E", "Detalle_Cantidad"))
             QueryDev.From(New TFrom("Inv_Dev_Proveedor_Encabezado", "D", True))
             QueryDev.From(New TFrom("Inv_Dev_Proveedor_Detalle", "E", True))
-            QueryDev.Where(New TField("E", "Emp_Id"), OperadoresFiltros.opIgual, New TField("D", "Emp_Id"))
-            QueryDev.Where(New TField("E", "Suc_Id"), OperadoresFiltros.opIgual, New TField("D", "Suc_Id"))
-            QueryDev.Where(New TField("E", "Bodega_Id"), OperadoresFiltros.opIgual, New TField("D", "Bodega_Id"))
-            QueryDev.Where(New TField("E", "Devolucion_Id"), OperadoresFiltros.opIgual, New TField("D", "Devolucion_Id"))
+            QueryDev.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            QueryDev.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
+            QueryDev.Where(New TField("E", "Bodega_Id"), OperadoresFiltros.Igual, New TField("D", "Bodega_Id"))
+            QueryDev.Where(New TField("E", "Devolucion_Id"), OperadoresFiltros.Igual, New TField("D", "Devolucion_Id"))
             ' Only returns in state "AP" are joined. Returns in any other state never affect the
             ' history.
-            QueryDev.Where(New TField("D", "Devolucion_Estado"), OperadoresFiltros.opIgual, New TValue("AP"))
+            QueryDev.Where(New TField("D", "Devolucion_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
 
 
             ' An inner join, so only purchase lines with at least one approved return for the same
             ' company, branch, boleta and article come back. Bodega is not matched here. Several
             ' return rows for one line repeat that line.
-            Dim JoinDev As New TJoin(TTipoJoin.InnerJoin,
+            Dim JoinDev As New TJoin(TTipoJoin.Inner,
                                     QueryDev,
                                     "F")
 
-            JoinDev.Where(New TField("F", "Emp_Id"), OperadoresFiltros.opIgual, New TField("C", "Emp_Id"))
-            JoinDev.Where(New TField("F", "Suc_Id"), OperadoresFiltros.opIgual, New TField("C", "Suc_Id"))
-            JoinDev.Where(New TField("F", "Boleta_Id"), OperadoresFiltros.opIgual, New TField("C", "Boleta_Id"))
-            JoinDev.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.opIgual, New TField("C", "Articulo_id"))
+            JoinDev.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            JoinDev.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
+            JoinDev.Where(New TField("F", "Boleta_Id"), OperadoresFiltros.Igual, New TField("C", "Boleta_Id"))
+            JoinDev.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
 
             ' Each computed column is a line quantity times a per-unit amount; for example 10
             ' units entered with a unit tax of 1.5 give Imp_Articulo = 15.
             Dim Imp_Articulo As New TExpOperation(New TField("C", "Detalle_Cantidad_Entrada"),
-                                                  OperacionExp.Multiplicacion,
+                                                  OperacionExp.Mult,
                                                   New TField("C", "Detalle_Impuesto"), "Imp_Articulo")
             Dim Imp_Bonificado As New TExpOperation(New TField("C", "Detalle_Bonificacion"),
-                                                  OperacionExp.Multiplicacion,
+                                                  OperacionExp.Mult,
                                                   New TField("C", "Detalle_Impuesto_Bonifica"), "Imp_Bonificado")
             Dim Total_Descuento As New TExpOperation(New TField("C", "Detalle_Cantidad_Entrada"),
-                                                 OperacionExp.Multiplicacion,
+                                                 OperacionExp.Mult,
                                                  New TField("C", "Detalle_Descuento"), "Total_Descuento")
             Dim Gasto As New TExpOperation(New TField("C", "Detalle_Cantidad_Entrada"),
-                                                 OperacionExp.Multiplicacion,
+                                                 OperacionExp.Mult,
                                                  New TField("C", "Detalle_Gasto"), "Gasto")
             Dim Gasto_Externo As New TExpOperation(New TField("C", "Detalle_Cantidad_Entrada"),
-                                                 OperacionExp.Multiplicacion,
+                                                 OperacionExp.Mult,
                                                  New TField("C", "Detalle_Gasto_Externo"), "Gasto_Externo")
 
             ' Applied after the descending date order, so these are the five most recent rows by
@@ -136,21 +136,21 @@ Partial Public Class TOrdenLocal
             Query.From(New TFrom("Boleta_Local_Detalle_Hist", "C", True))
             Query.From(JoinDev)
 
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(Param.Empresa))
-            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(Param.Sucursal))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             ' Rows from bodega 1 are excluded from the history.
-            Query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.opDiferente, New TValue(1))
+            Query.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Diferente, New TValue(1))
 
-            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("B", "Prov_Id"), OperadoresFiltros.opIgual, New TField("A", "Prov_Id"))
+            Query.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
-            Query.Where(New TField("C", "Emp_Id"), OperadoresFiltros.opIgual, New TField("A", "Emp_Id"))
-            Query.Where(New TField("C", "Suc_Id"), OperadoresFiltros.opIgual, New TField("A", "Suc_Id"))
-            Query.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.opIgual, New TField("A", "Bodega_Id"))
-            Query.Where(New TField("C", "Boleta_Id"), OperadoresFiltros.opIgual, New TField("A", "Boleta_Id"))
-            Query.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.opIgual, New TValue(Param.Articulo))
+            Query.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Query.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Query.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+            Query.Where(New TField("C", "Boleta_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Id"))
+            Query.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Articulo))
 
-            Query.OrdenBy("A", "Boleta_Fecha_Aplica", TipoOrden.Desc)
+            Query.OrdenBy("A", "Boleta_Fecha_Aplica", TipoOrden.Descendente)
 
             If Query.Open() Then
                 ' RowCount of zero is still a success: the method returns True with an empty table
@@ -210,14 +210,14 @@ Partial Public Class TOrdenLocal
             QryCorreosHtml.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
 
             QryCorreosHtml.From(New TFrom("EsquemaEmail", "A", True))
-            QryCorreosHtml.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.opIgual, New TValue(TTipo_Email.DirecctoProveedor))
+            QryCorreosHtml.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Email.DirecctoProveedor))
             ' Only sections above 3 belong to the special-order block. Ordering by section, then
             ' position, puts the section 4 headers before the section 5 rows and the section 6
             ' closing for each client.
-            QryCorreosHtml.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.opMayor, New TValue(3))
+            QryCorreosHtml.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Mayor, New TValue(3))
 
-            QryCorreosHtml.OrdenBy("A", "Email_Seccion", TipoOrden.Asc)
-            QryCorreosHtml.OrdenBy("A", "Email_Posicion", TipoOrden.Asc)
+            QryCorreosHtml.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
+            QryCorreosHtml.OrdenBy("A", "Email_Posicion", TipoOrden.Ascendente)
 
 
             If QryCorreosHtml.Open Then

@@ -24,10 +24,10 @@ Partial Public Class TOrdenLocal
             Q1.Selected(New TField("A", "Email_Html", "Html"))
             Q1.Selected(New TField("A", "Email_Etiquetas", "Etiquetas"))
             Q1.From(New TFrom("EsquemaEmail", "A", True))
-            Q1.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.EsIgual, New TValue(TTipo_Email.OTM))
+            Q1.Where(New TField("A", "Email_Tipo"), OperadoresFiltros.Igual, New TValue(TTipo_Email.OTM))
             ' Sections 4 and above are never loaded. Section values below 1 pass this filter but
             ' match no Case below, so they add nothing.
-            Q1.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.MenorQue, New TValue(4))
+            Q1.Where(New TField("A", "Email_Seccion"), OperadoresFiltros.Menor, New TValue(4))
             Q1.OrdenBy("A", "Email_Seccion", TipoOrden.Ascendente)
             ' Sorting by section first puts the header rows before the item rows and the totals.
             ' Within a section, Email_Posicion sets the order of the fragments.

@@ -72,22 +72,22 @@ Partial Public Class TOrdenLocal
 
                 ' The left join keeps every order line, even with no count. ISNULL in the select
                 ' then turns a missing count into 0.
-                Dim J_TEMP As New TJoin(TTipoJoin.LeftJoin, Q_TEMP, "B")
+                Dim J_TEMP As New TJoin(TTipoJoin.Left, Q_TEMP, "B")
 
                 J_TEMP.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' J1, J2, J4 and J5 refer to "temp", the alias given to the union in Q1's FROM.
                 ' They are attached to Q1, not to Q.
-                Dim J1 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B", True)
+                Dim J1 As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
                 J1.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 J1.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
 
                 ' J5 joins on B.Casa_Id, so J1, which brings in B, must be added to Q1 before J5.
-                Dim J5 As New TJoin(TTipoJoin.LeftJoin, "Casa", "F", True)
+                Dim J5 As New TJoin(TTipoJoin.Left, "Casa", "F", True)
                 J5.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
                 J5.Where(New TField("B", "Casa_Id"), OperadoresFiltros.Igual, New TField("F", "Casa_Id"))
 
-                Dim J2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_X_Proveedor_Agencia", "C", True)
+                Dim J2 As New TJoin(TTipoJoin.Left, "Articulo_X_Proveedor_Agencia", "C", True)
                 J2.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 J2.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
                 ' The header's agency and supplier are taken from the first "Encabezado" row. If
@@ -95,7 +95,7 @@ Partial Public Class TOrdenLocal
                 J2.Where(New TField("C", "Agencia_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Agencia_Id")))
                 J2.Where(New TField("C", "Prov_Id"), OperadoresFiltros.Igual, New TField(_Data.Tables("Encabezado").Rows(0).Item("Prov_Id")))
 
-                Dim J4 As New TJoin(TTipoJoin.LeftJoin, "Articulo_X_Bodega", "E", True)
+                Dim J4 As New TJoin(TTipoJoin.Left, "Articulo_X_Bodega", "E", True)
                 J4.Where(New TField("temp", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 J4.Where(New TField("temp", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
                 J4.Where(New TField("temp", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
@@ -188,7 +188,7 @@ Partial Public Class TOrdenLocal
                 ' The right join keeps every counted item. The order filters sit in the join
                 ' condition, so an item found only on another order still comes out unmatched
                 ' here.
-                Dim J_TEMP2 As New TJoin(TTipoJoin.RightJoin, Q_TEMP2, "B")
+                Dim J_TEMP2 As New TJoin(TTipoJoin.Right, Q_TEMP2, "B")
                 J_TEMP2.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_id"))
                 J_TEMP2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 J_TEMP2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
@@ -248,7 +248,7 @@ Partial Public Class TOrdenLocal
                 ' Keeping only rows with no matching order line makes Q_TEMP3 the counted items
                 ' missing from the order. Without this filter, matched items would appear twice
                 ' after the union.
-                Q_TEMP3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.FOneIsNull, Nothing)
+                Q_TEMP3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Es_Nulo, Nothing)
 
                 '                   UNION
                 Dim UNION_TEMP1 As New TUnion(_Transaccion.Conexion)

@@ -47,7 +47,7 @@ Partial Public Class TOrdenLocal
                 Tb_Temp.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
                 Tb_Temp.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Tipo))
                 ' Count lines whose Detalle_Estado is "BO" are left out of the sums.
-                Tb_Temp.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Distinto, New AccesoDatos.TValue("BO"))
+                Tb_Temp.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue("BO"))
                 ' The document is Pedido_Id when it is positive and Orden_Id otherwise. The same
                 ' choice is made for Tb_Detalle_Conteo and for the name lookup in Tb_Detalle, and
                 ' all three must stay in step.
@@ -57,7 +57,7 @@ Partial Public Class TOrdenLocal
                     Tb_Temp.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 End If
                 ' Only counts whose ids are not in the Conteos table are summed.
-                Tb_Temp.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
+                Tb_Temp.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.No_En, New AccesoDatos.TConjunto(str_ConteosWhere))
                 ' Emp, Suc and document are fixed by the filters above. Grouping therefore leaves
                 ' one row per article, and the join on Articulo_Id adds at most one count row to
                 ' each order line.
@@ -67,24 +67,24 @@ Partial Public Class TOrdenLocal
                 Tb_Temp.GroupBy("", "Conteo_Documento")
                 ' Inner join, so order lines with no counted sum are dropped from this half of the
                 ' union.
-                Dim join_Temp As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, Tb_Temp, "B")
+                Dim join_Temp As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, Tb_Temp, "B")
                 join_Temp.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
                 ' These joins are applied to the outer query, whose derived table is aliased
                 ' "temp". There B means Articulo, while inside the subqueries B is the counted
                 ' sum.
-                Dim Join_Detalle_fisico As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo", "B", True)
+                Dim Join_Detalle_fisico As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo", "B", True)
                 Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
                 Join_Detalle_fisico.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
 
                 ' Casa is joined on B.Casa_Id, so it has to be added to the FROM after the
                 ' Articulo join that defines B.
-                Dim Join_Casa As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Casa", "F", True)
+                Dim Join_Casa As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Casa", "F", True)
                 Join_Casa.Where(New AccesoDatos.TField("B", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Emp_Id"))
                 Join_Casa.Where(New AccesoDatos.TField("B", "Casa_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Casa_Id"))
 
                 ' The inner join drops every article that has no row for this order's agency and
                 ' supplier.
-                Dim Det_Proveedor As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo_X_Proveedor_Agencia", "C", True)
+                Dim Det_Proveedor As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo_X_Proveedor_Agencia", "C", True)
                 Det_Proveedor.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
                 Det_Proveedor.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Articulo_id"))
                 ' Agencia_Id and Prov_Id come from the first row of Encabezado, which must already
@@ -97,7 +97,7 @@ Partial Public Class TOrdenLocal
 
                 ' The inner join drops articles that have no Articulo_X_Bodega row for
                 ' _Cols.Bodega_Id in this branch.
-                Dim Bodega_Art As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.innerjoin, "Articulo_X_Bodega", "E", True)
+                Dim Bodega_Art As New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, "Articulo_X_Bodega", "E", True)
                 Bodega_Art.Where(New AccesoDatos.TField("temp", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
                 Bodega_Art.Where(New AccesoDatos.TField("temp", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Suc_Id"))
                 Bodega_Art.Where(New AccesoDatos.TField("temp", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Articulo_Id"))
@@ -167,18 +167,18 @@ Partial Public Class TOrdenLocal
                 Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
                 Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))
                 Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Conteo_Tipo"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Tipo))
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Distinto, New AccesoDatos.TValue("BO"))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("Detalle_Estado"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue("BO"))
                 If _Cols.Pedido_Id > 0 Then
                     Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Pedido_Id))
                 Else
                     Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Orden_Id))
                 End If
-                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.NoEn, New AccesoDatos.TConjunto(str_ConteosWhere))
+                Tb_Detalle_Conteo.Where(New AccesoDatos.TField("conteo_id"), AccesoDatos.OperadoresFiltros.No_En, New AccesoDatos.TConjunto(str_ConteosWhere))
                 Tb_Detalle_Conteo.GroupBy("", "Emp_Id")
                 Tb_Detalle_Conteo.GroupBy("", "Suc_id")
                 Tb_Detalle_Conteo.GroupBy("", "Articulo_Id")
                 Tb_Detalle_Conteo.GroupBy("", "Conteo_Documento")
-                Dim join_Detalle_Conteo As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.rightjoin, Tb_Detalle_Conteo, "B")
+                Dim join_Detalle_Conteo As New WELVAVEX.AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Right, Tb_Detalle_Conteo, "B")
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Articulo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Articulo_id"))
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Emp_Id))
                 join_Detalle_Conteo.Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Cols.Suc_Id))

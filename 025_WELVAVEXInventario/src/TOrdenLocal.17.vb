@@ -238,7 +238,7 @@ Partial Public Class TOrdenLocal
         cQuery.From(New TFrom("Articulo_Equivalente", "A", True))
         cQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
         cQuery.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
-        cQuery.OrdenBy("A", "Articulo_Fec_Actualizacion", TipoOrden.Desc)
+        cQuery.OrdenBy("A", "Articulo_Fec_Actualizacion", TipoOrden.Descendente)
 
         If cQuery.Open Then
 

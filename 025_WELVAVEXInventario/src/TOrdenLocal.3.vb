@@ -110,9 +110,9 @@ Partial Public Class TOrdenLocal
         Try
             ' Left joins keep an order that has no detail lines, warehouse or supplier.
             ' Columns from the missing table come back null.
-            Dim tOrdDet As New TJoin(TTipoJoin.LeftJoin, "Orden_Local_Detalle", "D", True)
-            Dim tBod As New TJoin(TTipoJoin.LeftJoin, "Bodega", "B", True)
-            Dim tProv As New TJoin(TTipoJoin.LeftJoin, "Proveedor", "C", True)
+            Dim tOrdDet As New TJoin(TTipoJoin.Left, "Orden_Local_Detalle", "D", True)
+            Dim tBod As New TJoin(TTipoJoin.Left, "Bodega", "B", True)
+            Dim tProv As New TJoin(TTipoJoin.Left, "Proveedor", "C", True)
 
             tOrdDet.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             tOrdDet.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
@@ -317,8 +317,8 @@ Partial Public Class TOrdenLocal
             ' The creation date is reduced to day text in YYYY_MM_DD form before comparing,
             ' and both bounds are inclusive. An order created late on the final day still
             ' matches, because its time of day is not compared.
-            _Sql.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
-            _Sql.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
+            _Sql.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            _Sql.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 
 
             ' These conditions act as inner joins. An order whose warehouse or supplier row is

@@ -61,7 +61,7 @@ Partial Public Class TOrdenLocal
             SQL.Selected(New TField("A", "Orden_Consignacion"))
             ' Fecha is returned as formatted text, not as a date. Callers that sort or compare on
             ' it work on strings.
-            SQL.Selected(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.FechaHora_DDMMYYYY, "Fecha"))
+            SQL.Selected(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.ddMMYYYY, "Fecha"))
             SQL.Selected(New TField("A", "Orden_Usuario_Crea"))
             SQL.Selected(New TField("A", "Orden_Fecha_Aplica"))
             SQL.Selected(New TField("A", "Orden_Usuario_Aplica"))
@@ -169,13 +169,13 @@ Partial Public Class TOrdenLocal
 
             ' The creation date is reduced to a year-month-day value before the comparison. Only
             ' the day counts toward the range, not the time of creation.
-            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.Fecha_YYYYMMDD), OperadoresFiltros.Mayor_ó_Igual_que, New TValue(pFecha_Inicial))
+            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
 
 
             SQL.Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Estado))
 
-            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.Fecha_YYYYMMDD), OperadoresFiltros.Mayor_ó_Igual_que, New TValue(pFecha_Inicial))
-            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.Fecha_YYYYMMDD), OperadoresFiltros.Menor_ó_Igual_que, New TValue(pFecha_Final))
+            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(pFecha_Inicial))
+            SQL.Where(New TDateTOString(New TField("A", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(pFecha_Final))
 
             If pProveedor <> 0 Then
                 SQL.Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProveedor))

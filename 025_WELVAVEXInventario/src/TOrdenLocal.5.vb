@@ -56,11 +56,11 @@ Partial Public Class TOrdenLocal
 
             ' Parameters are positional and must follow the procedure's order: company, branch,
             ' warehouse, order, voiding user.
-            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Usuario_Anula), TTipoParamSP.IN_)
+            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Usuario_Anula), TTipoParamSP.Input)
 
             If Not sp.Execute() Then
 
@@ -92,11 +92,11 @@ Partial Public Class TOrdenLocal
 
             sp.SpName = "Inv_Orden_Local_Anular"
 
-            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.IN_)
-            sp.Param(New TValue(_Cols.Usuario_Anula), TTipoParamSP.IN_)
+            sp.Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Bodega_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Orden_Id), TTipoParamSP.Input)
+            sp.Param(New TValue(_Cols.Usuario_Anula), TTipoParamSP.Input)
 
             If Not sp.Execute() Then
 
@@ -211,22 +211,22 @@ Partial Public Class TOrdenLocal
             Dim sp As TStoreProcedure = New TStoreProcedure(_Transaccion.Conexion)
             sp.ResultData = True
             sp.SpName = "Com_Sugerido_Sucursal"
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Empresa), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(2), TTipoParamSP.IN_)'tipo_orden: 0 compra directa  1 transferencia 2 orden local
-            sp.Param(New WELVAVEX.AccesoDatos.TConjuntoString(pParam.Casas), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Sucursal), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bodega), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(0), TTipoParamSP.IN_)'todos los proveedores = 0
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Proveedor), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Agencia), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.DiasPromVta), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.TipoSugerido), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.IncluirPedEspecial), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.IncluirDemanda), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bonificacion_Cubre_Sugerido), TTipoParamSP.IN_)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Empresa), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(2), TTipoParamSP.Input)'tipo_orden: 0 compra directa  1 transferencia 2 orden local
+            sp.Param(New WELVAVEX.AccesoDatos.TConjuntoString(pParam.Casas), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Sucursal), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bodega), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(0), TTipoParamSP.Input)'todos los proveedores = 0
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Proveedor), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Agencia), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.DiasPromVta), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.TipoSugerido), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.IncluirPedEspecial), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.IncluirDemanda), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TValue(pParam.Bonificacion_Cubre_Sugerido), TTipoParamSP.Input)
 
-            sp.Param(New TValue(pParam.TipoArticulo), TTipoParamSP.IN_)
-            sp.Param(New WELVAVEX.AccesoDatos.TConjuntoString(pParam.Departamentos), TTipoParamSP.IN_)
+            sp.Param(New TValue(pParam.TipoArticulo), TTipoParamSP.Input)
+            sp.Param(New WELVAVEX.AccesoDatos.TConjuntoString(pParam.Departamentos), TTipoParamSP.Input)
 
             If Not sp.Execute() Then
                 Save_Msg(Me, sp.MSG_Error, "SugerirArticulos")

@@ -134,8 +134,8 @@ Partial Public Class TOrdenLocal
             Qy.Selected(New TField("B", "DefDesc_Nombre", "Nombre"))
             ' Cast so percentage and amount come back numeric like the stored discounts, not
             ' integer from the literal 0.
-            Qy.Selected(New TCast(New TValue(0, "Detalle_Porcentaje"), TypeField.Numerico, "Detalle_Porcentaje"))
-            Qy.Selected(New TCast(New TValue(0, "Detalle_Monto"), TypeField.Numerico, "Detalle_Monto"))
+            Qy.Selected(New TCast(New TValue(0, "Detalle_Porcentaje"), TypeField.Float, "Detalle_Porcentaje"))
+            Qy.Selected(New TCast(New TValue(0, "Detalle_Monto"), TypeField.Float, "Detalle_Monto"))
 
 
             Qy.From(New TFrom("prov_def_Descuentos", "B", True))

@@ -22,9 +22,9 @@ Partial Public Class TOrdenLocal
             mQry.Selected(New TField("A", "Detalle_Impuesto_Porc"))
             mQry.Selected(New TField("A", "Detalle_Impuesto_Monto"))
 
-            mQry.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            mQry.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            mQry.Where(New TField("A", "CDirigida_id"), OperadoresFiltros.opIgual, New TValue(pCd_Id))
+            mQry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            mQry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            mQry.Where(New TField("A", "CDirigida_id"), OperadoresFiltros.Igual, New TValue(pCd_Id))
             If mQry.Open Then
                 If mQry.Data.Rows.Count > 0 Then
                     ' Rows go in one at a time on the shared transaction connection, so a
@@ -71,9 +71,9 @@ Partial Public Class TOrdenLocal
             Dim mQry As New TQuery(_Transaccion.Conexion)
             mQry.Selected(New TField("A", "Orden_Estado"))
             mQry.From(New TFrom("Orden_Local_Encabezado", "A", True))
-            mQry.Where(New TField("Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            mQry.Where(New TField("Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            mQry.Where(New TField("Orden_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Orden_Id))
+            mQry.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            mQry.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            mQry.Where(New TField("Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
             If mQry.Open Then
                 If mQry.RowCount > 0 Then Return mQry.Data.Rows(0)("Orden_Estado")
                 Return ""
@@ -98,9 +98,9 @@ Partial Public Class TOrdenLocal
             mQry.Selected(New TField("A", "Orden_Id"))
             mQry.Selected(New TField("A", "Pedido_Id"))
             mQry.From(New TFrom("Orden_Local_Encabezado", "A", True))
-            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            mQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            mQry.Where(New TField("A", "Orden_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Orden_Id))
+            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            mQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            mQry.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
             If mQry.Open Then
                 If mQry.RowCount > 0 Then
                     _Data.Tables.Add(mQry.Data)
@@ -132,14 +132,14 @@ Partial Public Class TOrdenLocal
     Public Function Devuelve_Cantidad_Pendiente() As Boolean
         Try
             Dim mQry As New TQuery(_Transaccion.Conexion)
-            Dim EXP_1 As New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.BR_Sub, New TField("A", "Detalle_Bonifica"))
-            Dim EXP_2 As New TExpOperation(New TField("A", "Detalle_Recibido"), OperacionExp.BR_Sub, New TField("A", "Detalle_Recibido_Bonifica"))
-            Dim Exp_3 As New TExpOperation(New TExpOperation(EXP_1, OperacionExp.BR_Sum, EXP_2), OperacionExp.BR_Sum, New TField("A", "Detalle_Cancelado"))
+            Dim EXP_1 As New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Resta, New TField("A", "Detalle_Bonifica"))
+            Dim EXP_2 As New TExpOperation(New TField("A", "Detalle_Recibido"), OperacionExp.Resta, New TField("A", "Detalle_Recibido_Bonifica"))
+            Dim Exp_3 As New TExpOperation(New TExpOperation(EXP_1, OperacionExp.Suma, EXP_2), OperacionExp.Suma, New TField("A", "Detalle_Cancelado"))
             mQry.Selected(New TSum(Exp_3, "Pendiente"))
             mQry.From(New TFrom("Orden_Local_Detalle", "A", True))
-            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-            mQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Suc_Id))
-            mQry.Where(New TField("A", "Orden_Id"), OperadoresFiltros.opIgual, New TValue(_Cols.Orden_Id))
+            mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            mQry.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            mQry.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Orden_Id))
             If mQry.Open Then
                 ' Callers find the result by this name. A second call on the same _Data adds a
                 ' duplicate table name, which ADO.NET rejects, so the catch returns False.
@@ -236,10 +236,10 @@ Partial Public Class TOrdenLocal
         Dim mQry As New TQuery(_Transaccion.Conexion)
         mQry.Selected(New TMax(New TField("A", "Detalle_Id"), "Maximo"))
         mQry.From(New TFrom("Inv_Pedido_Web_Estatus_Detalle", "A", True))
-        mQry.Where(New TField("A", "Emp_id"), OperadoresFiltros.opIgual, New TValue(_Cols.Emp_Id))
-        mQry.Where(New TField("A", "Suc_id"), OperadoresFiltros.opIgual, New TValue(pSuc_Origen))
-        mQry.Where(New TField("A", "Prefactura_id"), OperadoresFiltros.opIgual, New TValue(pPrefactura_Id))
-        mQry.Where(New TField("A", "Pedidoweb_id"), OperadoresFiltros.opIgual, New TValue(pPedidoweb_Id))
+        mQry.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        mQry.Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TValue(pSuc_Origen))
+        mQry.Where(New TField("A", "Prefactura_id"), OperadoresFiltros.Igual, New TValue(pPrefactura_Id))
+        mQry.Where(New TField("A", "Pedidoweb_id"), OperadoresFiltros.Igual, New TValue(pPedidoweb_Id))
         If mQry.Open Then
             ' MAX over zero rows returns a single NULL row, which is why DBNull maps to 1.
             If IsDBNull(mQry.Data.Rows(0).Item("Maximo")) Then

@@ -132,64 +132,64 @@ Partial Public Class TOrdenLocal
             ' The discount per unit is pMonto_Unidad / 100 times the percentage. A unit amount of
             ' 250 at 4 percent gives 2.5 * 4 = 10. A null percentage makes this null, and the
             ' TIsNull around it in the select turns that into 0.
-            Dim Exp0 As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Multiplicacion, New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
+            Dim Exp0 As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Mult, New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
 
-            Dim join0 As New TJoin(TTipoJoin._Inner, "Articulo_Prov_Agencia_Descuento", "B", True)
-            join0.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            join0.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros._Igual, New TField("A", "DefDesc_Id"))
-            join0.Where(New TField("B", "Prov_Id"), OperadoresFiltros._Igual, New TValue(pProv_Id))
-            join0.Where(New TField("B", "Agencia_Id"), OperadoresFiltros._Igual, New TValue(pAgenciaProv_Id))
-            join0.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+            Dim join0 As New TJoin(TTipoJoin.Inner, "Articulo_Prov_Agencia_Descuento", "B", True)
+            join0.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            join0.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros.Igual, New TField("A", "DefDesc_Id"))
+            join0.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            join0.Where(New TField("B", "Agencia_Id"), OperadoresFiltros.Igual, New TValue(pAgenciaProv_Id))
+            join0.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
             ' The window is checked against this machine's clock when the query is built, not
             ' against the database server's time.
-            join0.Where(New TField("B", "Detalle_Fecha_Inicial"), OperadoresFiltros._Menorigual, New TValue(Now))
-            join0.Where(New TField("B", "Detalle_Fecha_Final"), OperadoresFiltros._Mayorigual, New TValue(Now))
+            join0.Where(New TField("B", "Detalle_Fecha_Inicial"), OperadoresFiltros.MenorOIgual, New TValue(Now))
+            join0.Where(New TField("B", "Detalle_Fecha_Final"), OperadoresFiltros.MayorOIgual, New TValue(Now))
 
             ' These constant columns only give both union branches the shape of the discount
             ' table. Their values are replaced when the rows are copied.
-            Query0.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField._String, "Emp_Id"))
-            Query0.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField._String, "Suc_Id"))
+            Query0.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Varchar, "Emp_Id"))
+            Query0.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Varchar, "Suc_Id"))
             Query0.Selected(New TValue(0, "Orden_Id"))
-            Query0.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField._String, "Detalle_Id"))
+            Query0.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Varchar, "Detalle_Id"))
             Query0.Selected(New TValue(pArticulo_Id, "Articulo_Id"))
             Query0.Selected(New TField("A", "DefDesc_Id", "Id"))
             Query0.Selected(New TField("A", "DefDesc_Nombre", "Nombre"))
             Query0.Selected(IsNull)
-            Query0.Selected(New TIsNull(Exp0, New TCast(New TValue(0), TypeField._Decimal), "Detalle_Monto"))
+            Query0.Selected(New TIsNull(Exp0, New TCast(New TValue(0), TypeField.Float), "Detalle_Monto"))
             Query0.From(New TFrom("Prov_Def_Descuentos", "A", True))
             Query0.From(join0)
-            Query0.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            Query0.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' Only definitions flagged DefDesc_Aplica_Fecha = 1 go through this branch. It also
             ' requires the agency to match and today to fall between Detalle_Fecha_Inicial and
             ' Detalle_Fecha_Final, both ends inclusive.
-            Query0.Where(New TField("A", "DefDesc_Aplica_Fecha"), OperadoresFiltros._Igual, New TValue(1))
+            Query0.Where(New TField("A", "DefDesc_Aplica_Fecha"), OperadoresFiltros.Igual, New TValue(1))
 
             '-------------------- Nueva logica-----------------
             Dim IsNull1 As New TIsNull(New TField("B", "Detalle_Porcentaje"), New TValue(0), "Detalle_Porcentaje")
-            Dim Exp1 As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Multiplicacion, New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
+            Dim Exp1 As New TExpOperation(New TValue(pMonto_Unidad / 100), OperacionExp.Mult, New TField("B", "Detalle_Porcentaje"), "Detalle_Monto")
 
-            Dim join1 As New TJoin(TTipoJoin._Inner, "Articulo_Prov_Agencia_Descuento", "B", True)
-            join1.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            join1.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros._Igual, New TField("A", "DefDesc_Id"))
-            join1.Where(New TField("B", "Prov_Id"), OperadoresFiltros._Igual, New TValue(pProv_Id))
-            join1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TValue(pArticulo_Id))
+            Dim join1 As New TJoin(TTipoJoin.Inner, "Articulo_Prov_Agencia_Descuento", "B", True)
+            join1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            join1.Where(New TField("B", "DefDesc_Id"), OperadoresFiltros.Igual, New TField("A", "DefDesc_Id"))
+            join1.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
+            join1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
 
             Dim Query1 As New TQuery(_Transaccion.Conexion)
-            Query1.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField._String, "Emp_Id"))
-            Query1.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField._String, "Suc_Id"))
+            Query1.Selected(New TCast(New TValue(0, "Emp_Id"), TypeField.Varchar, "Emp_Id"))
+            Query1.Selected(New TCast(New TValue(0, "Suc_Id"), TypeField.Varchar, "Suc_Id"))
             Query1.Selected(New TValue(0, "Orden_Id"))
-            Query1.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField._String, "Detalle_Id"))
+            Query1.Selected(New TCast(New TValue(0, "Detalle_Id"), TypeField.Varchar, "Detalle_Id"))
             Query1.Selected(New TValue(pArticulo_Id, "Articulo_Id"))
             Query1.Selected(New TField("A", "DefDesc_Id", "Id"))
             Query1.Selected(New TField("A", "DefDesc_Nombre", "Nombre"))
             Query1.Selected(IsNull1)
-            Query1.Selected(New TIsNull(Exp1, New TCast(New TValue(0), TypeField._Decimal), "Detalle_Monto"))
+            Query1.Selected(New TIsNull(Exp1, New TCast(New TValue(0), TypeField.Float), "Detalle_Monto"))
             Query1.From(New TFrom("Prov_Def_Descuentos", "A", True))
             Query1.From(join1)
-            Query1.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
+            Query1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' Definitions with DefDesc_Aplica_Fecha = 0 are matched on supplier and article only,
             ' so they apply whatever agency or validity dates are stored with the discount.
-            Query1.Where(New TField("A", "DefDesc_Aplica_Fecha"), OperadoresFiltros._Igual, New TValue(0))
+            Query1.Where(New TField("A", "DefDesc_Aplica_Fecha"), OperadoresFiltros.Igual, New TValue(0))
 
 
             '-------------------- Nueva logica fin -----------------
@@ -255,26 +255,26 @@ Partial Public Class TOrdenLocal
             Dim Query As New TQuery(_Transaccion.Conexion)
             ' The tax per unit is Detalle_Costo_Bruto / 100 times the branch rate, taken on the
             ' gross cost. A cost of 200 at 15 percent gives 2 * 15 = 30.
-            Dim Detalle_Impuesto As New TExpOperation(New TValue(pDr("Detalle_Costo_Bruto") / 100), OperacionExp.Multiplicacion, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
+            Dim Detalle_Impuesto As New TExpOperation(New TValue(pDr("Detalle_Costo_Bruto") / 100), OperacionExp.Mult, New TField("B", "Impuesto_Porcentaje"), "Detalle_Monto")
 
             Query.Selected(New TValue(pDr("Articulo_Id"), "Articulo_Id"))
             Query.Selected(New TIsNull(New TField("B", "Impuesto_Id", "Id"), New TValue(0), "Id"))
             ' Detalle_CostoConDesc is always written as 0 by this method.
-            Query.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField._Decimal, "Detalle_CostoConDesc"))
+            Query.Selected(New TCast(New TValue(0, "Detalle_CostoConDesc"), TypeField.Float, "Detalle_CostoConDesc"))
             Query.Selected(New TIsNull(New TField("B", "Impuesto_Porcentaje", "Detalle_Impuesto_Porc"), New TValue(0), "Detalle_Impuesto_Porc"))
-            Query.Selected(New TCast(Detalle_Impuesto, TypeField._Decimal, "Detalle_Impuesto_Monto"))
+            Query.Selected(New TCast(Detalle_Impuesto, TypeField.Float, "Detalle_Impuesto_Monto"))
 
             Query.From(New TFrom("Impuesto_Articulo", "A", True))
             Query.From(New TFrom("Impuesto_Sucursal", "B", True))
-            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros._Distinto, New TValue(0))
-            Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros._Igual, New TValue(pDr("Articulo_Id")))
-            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros._Igual, New TField("A", "Emp_id"))
-            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TValue(_Cols.Suc_Id))
-            Query.Where(New TField("B", "Impuesto_id"), OperadoresFiltros._Igual, New TField("A", "Impuesto_id"))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
+            Query.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pDr("Articulo_Id")))
+            Query.Where(New TField("B", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+            Query.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query.Where(New TField("B", "Impuesto_id"), OperadoresFiltros.Igual, New TField("A", "Impuesto_id"))
             ' Only taxes enabled for purchases at the order's branch (_Cols.Suc_Id) are returned.
             ' The article must also carry a non-zero Impuesto_Id.
-            Query.Where(New TField("B", "Impuesto_Aplica_Compra"), OperadoresFiltros._Igual, New TValue(1))
+            Query.Where(New TField("B", "Impuesto_Aplica_Compra"), OperadoresFiltros.Igual, New TValue(1))
 
             If Query.Open Then
                 If Query.RowCount > 0 Then

@@ -72,8 +72,8 @@ Partial Public Class TOrdenLocal
                         ' Detalle_Gasto. For example, a cost of 250 with a specific tax of 50
                         ' gives 2 for the second part.
                         Dim vFormula1 As New TExpOperation(New TField("AxPA_Costo"), OperacionExp.Resta, New TField("AxPA_Impuesto_Especifico"))
-                        Dim vFormula2 As New TExpOperation(vFormula1, OperacionExp.Dividido, New TValue(100))
-                        Dim vFormula3 As New TExpOperation(New TField("AxPA_Monto_Estiba"), OperacionExp.Multiplicacion, vFormula2, "Detalle_Gasto")
+                        Dim vFormula2 As New TExpOperation(vFormula1, OperacionExp.Div, New TValue(100))
+                        Dim vFormula3 As New TExpOperation(New TField("AxPA_Monto_Estiba"), OperacionExp.Mult, vFormula2, "Detalle_Gasto")
 
                         vQryLinea.Selected(New TField("AxPA_Costo"))
                         vQryLinea.Selected(New TField("AxPA_Parte"))

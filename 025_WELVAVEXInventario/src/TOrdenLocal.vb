@@ -76,14 +76,14 @@ Partial Public Class TOrdenLocal
             v_Join0.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.igual, New TField("AxS", "Articulo_id"))
 
             ' Only taxes flagged to apply to sales count toward the price percentage.
-            Dim v_Join As New TJoin(TTipoJoin.LeftJoin, "Impuesto_Sucursal", "B", True)
+            Dim v_Join As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "B", True)
             v_Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TField("B", "Emp_Id"))
             v_Join.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.igual, New TField("B", "Impuesto_Id"))
             v_Join.Where(New TField("B", "Impuesto_Aplica_Venta"), OperadoresFiltros.igual, New TValue(1))
 
             ' Left join on the main image; IsNull below covers a line with no main image or a
             ' main image row whose path is null.
-            Dim v_Join1 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "I", True)
+            Dim v_Join1 As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "I", True)
             v_Join1.Where(New TField("I", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             v_Join1.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.igual, New TField("A", "Articulo_id"))
             v_Join1.Where(New TField("I", "Imagen_Principal"), OperadoresFiltros.igual, New TValue(1))
@@ -135,7 +135,7 @@ Partial Public Class TOrdenLocal
             ' An empty Estado means no state filter. Otherwise only lines whose Detalle_Estado
             ' sorts below it are kept, as a string comparison.
             If _Cols.Estado <> "" Then
-                v_Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.menor_que, New TValue(_Cols.Estado))
+                v_Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Menor, New TValue(_Cols.Estado))
             End If
             If v_Query.Open Then
                 v_Query.Data.TableName = "Detalle"

@@ -113,7 +113,7 @@ Partial Public Class TPedido
                 .GroupBy("D", "Suc_id")
                 .GroupBy("D", "Emp_Id")
 
-                _JConteos = New TJoin(TTipoJoin.LeftOuter, _Qry, "C")
+                _JConteos = New TJoin(TTipoJoin.Left, _Qry, "C")
                 _JConteos.Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 _JConteos.Where(New TField("C", "Suc_id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
                 _JConteos.Where(New TField("C", "Conteo_Documento"), OperadoresFiltros.Igual, New TField("A", "Pedido_Id"))
@@ -129,7 +129,7 @@ Partial Public Class TPedido
                     .Selected(New TField("A", "Pedido_Id", "Id"))
                     .Selected(New TField("B", "Bodega_Id"))
                     .Selected(New TField("B", "Bodega_Nombre"))
-                    .Selected(New TDateTOString(New TField("A", "Pedido_Fecha_Crea"), FormatoFechas.AAAAMMDD, "Fecha"))
+                    .Selected(New TDateTOString(New TField("A", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd, "Fecha"))
                     .Selected(New TField("A", "Pedido_Estado"))
                     ' Orders with no matching counts get 0 instead of NULL.
                     .Selected(New TIsNull(New TField("C", "Conteos"), New TValue(0), "Conteos"))
@@ -253,11 +253,11 @@ Partial Public Class TPedido
 
                             .SpName = "Inv_Despacho_AsignaPrep"
 
-                            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.In)
+                            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
 
                             If Not .Execute() Then
                                 Metodos.Save_Msg(Me, Sp.MSG_Error, "Asignar_Preparador")
@@ -281,11 +281,11 @@ Partial Public Class TPedido
 
                             .SpName = "Inv_Despacho_AsignaPrep"
 
-                            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.In)
-                            .Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.In)
+                            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
+                            .Param(New TValue(_Cols.Usuario_Aplica), TTipoParamSP.Input)
 
                             If Not .Execute() Then
                                 Metodos.Save_Msg(Me, Sp.MSG_Error, "Asignar_Preparador")
@@ -348,13 +348,13 @@ myError:
                 .ResultData = True
                 .SpName = "Lista_PedidosPendientes"
 
-                .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.In)
-                .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.In)
-                .Param(New TValue(pFecha_Desde), TTipoParamSP.In)
+                .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+                .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+                .Param(New TValue(pFecha_Desde), TTipoParamSP.Input)
                 ' The upper date is sent one day later, so day 10 goes out as day 11. Times within
                 ' the last day then fall before the value passed.
-                .Param(New TValue(pFecha_Hasta.AddDays(1)), TTipoParamSP.In)
-                .Param(New TValue(pCliente_id), TTipoParamSP.In)
+                .Param(New TValue(pFecha_Hasta.AddDays(1)), TTipoParamSP.Input)
+                .Param(New TValue(pCliente_id), TTipoParamSP.Input)
 
                 If Not .Execute() Then
                     Metodos.Save_Msg(Me, .MSG_Error, "ListaPedidosPendientes")
@@ -400,12 +400,12 @@ myError:
 
             .SpName = "INV_Despacho_PickingList"
 
-            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Usuario_Prepara), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Transporte), TTipoParamSP.In)
+            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Usuario_Prepara), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Transporte), TTipoParamSP.Input)
 
             ' A failure here sets _MsgError but is not logged through Save_Msg. Only the second
             ' call is logged.
@@ -422,10 +422,10 @@ myError:
 
             .SpName = "INV_Despacho_PickingList_IMP"
 
-            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.In)
-            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.In)
+            .Param(New TValue(_Cols.Emp_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.CEDI_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Suc_Id), TTipoParamSP.Input)
+            .Param(New TValue(_Cols.Pedido_Id), TTipoParamSP.Input)
 
             If Not .Execute() Then
                 Metodos.Save_Msg(Me, .MSG_Error, "Despacho_PickingList")
@@ -483,12 +483,12 @@ myError:
                     ' Cleared for each row before that row's parameters are added.
                     Sp.Clear()
                     Sp.SpName = "INV_Despacho_PickingList"
-                    Sp.Param(New TValue(_row!Emp_Id), TTipoParamSP.In)
-                    Sp.Param(New TValue(_row!CEDI_Id), TTipoParamSP.In)
-                    Sp.Param(New TValue(_row!Suc_Id), TTipoParamSP.In)
-                    Sp.Param(New TValue(_row!Pedido_Id), TTipoParamSP.In)
-                    Sp.Param(New TValue(Col.Usuario_Aplica), TTipoParamSP.In)
-                    Sp.Param(New TValue(_row!Pedido_Transporte), TTipoParamSP.In)
+                    Sp.Param(New TValue(_row!Emp_Id), TTipoParamSP.Input)
+                    Sp.Param(New TValue(_row!CEDI_Id), TTipoParamSP.Input)
+                    Sp.Param(New TValue(_row!Suc_Id), TTipoParamSP.Input)
+                    Sp.Param(New TValue(_row!Pedido_Id), TTipoParamSP.Input)
+                    Sp.Param(New TValue(Col.Usuario_Aplica), TTipoParamSP.Input)
+                    Sp.Param(New TValue(_row!Pedido_Transporte), TTipoParamSP.Input)
 
                     ' Processing stops at the first failing order. Orders already handled stay as
                     ' the procedure left them.

@@ -90,7 +90,7 @@ Partial Public Class TPedido
             End If
             'JOIN 
             Dim ExistenciaCEDI As New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("F", "AxB_Existencia"), WELVAVEX.AccesoDatos.OperacionExp.resta, New WELVAVEX.AccesoDatos.TField("F", "AxB_Comprometido"), "ExistenciaCEDI")
-            Dim Jon_Bodega_CEDi As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_x_Bodega", "F", True)
+            Dim Jon_Bodega_CEDi As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_x_Bodega", "F", True)
             Jon_Bodega_CEDi.Where(New WELVAVEX.AccesoDatos.TField("F", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             ' Distribution center stock uses Param.CEDI and Param.BodegaCEDI. The purchase data
             ' and branch stock use Param.Sucursal and Param.Bodega.
@@ -98,13 +98,13 @@ Partial Public Class TPedido
             Jon_Bodega_CEDi.Where(New WELVAVEX.AccesoDatos.TField("F", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.BodegaCEDI))
             Jon_Bodega_CEDi.Where(New WELVAVEX.AccesoDatos.TField("F", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
 
-            Dim Join_AxC As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_x_Compra", "AxC", True)
+            Dim Join_AxC As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_x_Compra", "AxC", True)
             Join_AxC.Where(New WELVAVEX.AccesoDatos.TField("AxC", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             Join_AxC.Where(New WELVAVEX.AccesoDatos.TField("AxC", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.Sucursal))
             Join_AxC.Where(New WELVAVEX.AccesoDatos.TField("AxC", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.Bodega))
             Join_AxC.Where(New WELVAVEX.AccesoDatos.TField("AxC", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
 
-            Dim Join_Bodega As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_x_Bodega", "AxB", True)
+            Dim Join_Bodega As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
             ' This join keys on AxC columns, not A, so it must be added after Join_AxC. When the
             ' branch has no Articulo_x_Compra row, stock is null as well.
             Join_Bodega.Where(New WELVAVEX.AccesoDatos.TField("AxB", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("AxC", "Emp_Id"))
@@ -112,7 +112,7 @@ Partial Public Class TPedido
             Join_Bodega.Where(New WELVAVEX.AccesoDatos.TField("AxB", "Bodega_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("AxC", "Bodega_Id"))
             Join_Bodega.Where(New WELVAVEX.AccesoDatos.TField("AxB", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("AxC", "Articulo_Id"))
 
-            Dim Joint_proveedor As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_x_Proveedor_Agencia", "C", True)
+            Dim Joint_proveedor As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_x_Proveedor_Agencia", "C", True)
             Joint_proveedor.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             Joint_proveedor.Where(New WELVAVEX.AccesoDatos.TField("C", "Prov_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.Proveedor))
             Joint_proveedor.Where(New WELVAVEX.AccesoDatos.TField("C", "Agencia_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.Agencia))
@@ -121,7 +121,7 @@ Partial Public Class TPedido
             Joint_proveedor.Where(New WELVAVEX.AccesoDatos.TField("C", "AxPA_Disponible"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(1))
             Joint_proveedor.Where(New WELVAVEX.AccesoDatos.TField("C", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
 
-            Dim Join_costo As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "AxS", True)
+            Dim Join_costo As New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Articulo_x_Sucursal", "AxS", True)
             Join_costo.Where(New WELVAVEX.AccesoDatos.TField("AxS", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
             Join_costo.Where(New WELVAVEX.AccesoDatos.TField("AxS", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TValue(Param.CEDI))
             Join_costo.Where(New WELVAVEX.AccesoDatos.TField("AxS", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))

@@ -21,8 +21,8 @@ Partial Public Class TPedido
                 '1.  Buscar la existencia del articulo padre
                 Mysql.Selected(New TField("A", "Articulo_Factor_Unitario"))
                 Mysql.From(New TFrom("Articulo", "A", True))
-                Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-                Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TValue(pRow("Articulo_Codigo_Padre")))
+                Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
                 If Mysql.Open() Then
                     ' If the article or its warehouse row is missing, this branch adds
                     ' nothing.
@@ -35,10 +35,10 @@ Partial Public Class TPedido
                         Mysql.Selected(New TField("A", "AxB_Existencia"))
                         Mysql.Selected(New TField("A", "AxB_Comprometido"))
                         Mysql.From(New TFrom("Articulo_X_Bodega", "A", True))
-                        Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-                        Mysql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(pParam.CEDI))
-                        Mysql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(pParam.BodegaCEDI))
-                        Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TValue(pRow("Articulo_Codigo_Padre")))
+                        Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                        Mysql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.CEDI))
+                        Mysql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pParam.BodegaCEDI))
+                        Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Padre")))
                         If Mysql.Open() Then
                             If Mysql.RowCount > 0 Then
                                 ' The parent's net stock is converted by the parent's unit
@@ -57,8 +57,8 @@ Partial Public Class TPedido
                 Mysql.Clear()
                 Mysql.Selected(New TField("A", "Articulo_Factor_Unitario"))
                 Mysql.From(New TFrom("Articulo", "A", True))
-                Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-                Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TValue(pRow("Articulo_Id")))
+                Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Id")))
                 If Mysql.Open() Then
                     If Mysql.RowCount > 0 Then
                         Factor_Articulo = Mysql.Data.Rows(0)("Articulo_Factor_Unitario")
@@ -66,10 +66,10 @@ Partial Public Class TPedido
                         Mysql.Selected(New TField("A", "AxB_Existencia"))
                         Mysql.Selected(New TField("A", "AxB_Comprometido"))
                         Mysql.From(New TFrom("Articulo_X_Bodega", "A", True))
-                        Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-                        Mysql.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(pParam.CEDI))
-                        Mysql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros._igual, New TValue(pParam.BodegaCEDI))
-                        Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros._igual, New TValue(pRow("Articulo_Codigo_Hijo")))
+                        Mysql.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+                        Mysql.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.CEDI))
+                        Mysql.Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(pParam.BodegaCEDI))
+                        Mysql.Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TValue(pRow("Articulo_Codigo_Hijo")))
                         If Mysql.Open() Then
                             If Mysql.RowCount > 0 Then
                                 ' The child's net stock is divided by the factor read for the
@@ -98,21 +98,21 @@ Partial Public Class TPedido
             Dim MyUpdate As New TUpdate(Me._Transaccion.Conexion)
 
             MyUpdate.Table = "Pedido_Detalle"
-            MyUpdate.SetValue("Detalle_Existencia_CEDI", New TExpOperation(New TField("AxB", "AxB_Existencia"), OperacionExp._resta, New TField("AxB", "AxB_Comprometido")))
+            MyUpdate.SetValue("Detalle_Existencia_CEDI", New TExpOperation(New TField("AxB", "AxB_Existencia"), OperacionExp.Resta, New TField("AxB", "AxB_Comprometido")))
 
             MyUpdate.From(New TFrom("Pedido_Detalle", "A", True))
             MyUpdate.From(New TFrom("Articulo_x_Bodega", "AxB", True))
 
-            MyUpdate.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(Param.Empresa))
-            MyUpdate.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(Param.Sucursal))
-            MyUpdate.Where(New TField("A", "Pedido_Id"), OperadoresFiltros._igual, New TValue(Param.Pedido))
+            MyUpdate.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            MyUpdate.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            MyUpdate.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(Param.Pedido))
 
-            MyUpdate.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros._igual, New TValue(Param.CEDI))
-            MyUpdate.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros._igual, New TValue(Param.BodegaCEDI))
+            MyUpdate.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
+            MyUpdate.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.BodegaCEDI))
             ' These join conditions tie each order line to its own article's stock row in the
             ' same company.
-            MyUpdate.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros._igual, New TField("A", "Articulo_Id"))
-            MyUpdate.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
+            MyUpdate.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+            MyUpdate.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
             If MyUpdate.Execute() Then
                 Return True
@@ -136,17 +136,17 @@ Partial Public Class TPedido
         Try
 
             'realizar dos joins uno con Pedido_Detalle y otro con Bodega
-            Dim Join As New TJoin(TTipoJoin.LEFT_JOIN, "Pedido_Detalle", "D", True), JoinB As New TJoin(TTipoJoin.LEFT_JOIN, "Bodega", "B", True)
+            Dim Join As New TJoin(TTipoJoin.Left, "Pedido_Detalle", "D", True), JoinB As New TJoin(TTipoJoin.Left, "Bodega", "B", True)
 
-            Join.Where(New TField("D", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            Join.Where(New TField("D", "Suc_Id"), OperadoresFiltros._igual, New TField("A", "Suc_Id"))
-            Join.Where(New TField("D", "Pedido_Id"), OperadoresFiltros._igual, New TField("A", "Pedido_Id"))
+            Join.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Join.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            Join.Where(New TField("D", "Pedido_Id"), OperadoresFiltros.Igual, New TField("A", "Pedido_Id"))
 
-            JoinB.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            JoinB.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TField("A", "Cedi_Id"))
+            JoinB.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            JoinB.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
             ' The warehouse is looked up under the order's Cedi_Id, as in
             ' ConsultarPedidos_X_Fechas.
-            JoinB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros._igual, New TField("A", "Bodega_Cedi"))
+            JoinB.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Cedi"))
 
             Dim MyQuery As New TQuery(_Transaccion.Conexion)
             MyQuery.Selected(New TField("A", "Pedido_Id"))
@@ -158,15 +158,15 @@ Partial Public Class TPedido
             MyQuery.From(New TFrom("Pedido_Encabezado", "A", True))
             MyQuery.From(Join)
             MyQuery.From(JoinB)
-            MyQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-            MyQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(pParam.Sucursal))
+            MyQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            MyQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 
             ' The state "TO" means no state filter.
             If pParam.Estado <> "TO" Then
-                MyQuery.Where(New TField("A", "Pedido_Estado"), OperadoresFiltros._igual, New TValue(pParam.Estado))
+                MyQuery.Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
             End If
 
-            MyQuery.OrdenBy("A", "Pedido_Id", TipoOrden._desc)
+            MyQuery.OrdenBy("A", "Pedido_Id", TipoOrden.Descendente)
 
             If MyQuery.Open() Then
                 ' _Eof is set from the query's row count before the data is swapped in.
@@ -207,22 +207,22 @@ Partial Public Class TPedido
             MyQuery.Selected(New TField("A", "Pedido_Estado"))
             MyQuery.From(New TFrom("Pedido_Encabezado", "A", True))
             MyQuery.From(New TFrom("Bodega", "B", True))
-            MyQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual, New TValue(pParam.Empresa))
-            MyQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros._igual, New TValue(pParam.Sucursal))
+            MyQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pParam.Empresa))
+            MyQuery.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pParam.Sucursal))
 
             If pParam.Estado <> "TO" Then
-                MyQuery.Where(New TField("A", "Pedido_Estado"), OperadoresFiltros._igual, New TValue(pParam.Estado))
+                MyQuery.Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(pParam.Estado))
             End If
-            MyQuery.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros._mayor_igual, New TValue(pParam.FechaDesde))
+            MyQuery.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
             ' Both date bounds are inclusive.
-            MyQuery.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros._menor_igual, New TValue(pParam.FechaHasta))
+            MyQuery.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
             ' These conditions join in the WHERE clause, so an order with no matching
             ' warehouse row under its Cedi_Id is left out.
-            MyQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros._igual, New TField("A", "Emp_Id"))
-            MyQuery.Where(New TField("B", "Suc_Id"), OperadoresFiltros._igual, New TField("A", "Cedi_Id"))
-            MyQuery.Where(New TField("B", "Bodega_Id"), OperadoresFiltros._igual, New TField("A", "Bodega_Cedi"))
+            MyQuery.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            MyQuery.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
+            MyQuery.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Cedi"))
 
-            MyQuery.OrdenBy("A", "Pedido_Id", TipoOrden._desc)
+            MyQuery.OrdenBy("A", "Pedido_Id", TipoOrden.Descendente)
 
             If MyQuery.Open() Then
                 _Eof = MyQuery.RowCount <= 0
@@ -253,22 +253,22 @@ Partial Public Class TPedido
             MySp.ResultData = True
             MySp.SpName = "Com_Sugerido_Sucursal"
             ' Parameters are positional, so this order must match the procedure's signature.
-            MySp.Param(New TValue(pParam.Empresa), TTipoParamSP._Default)
-            MySp.Param(New TValue(1), TTipoParamSP._Default)
+            MySp.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+            MySp.Param(New TValue(1), TTipoParamSP.Input)
             ' The house and department lists are passed as sets of strings.
-            MySp.Param(New TConjuntoString(pParam.Casas), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.Sucursal), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.Bodega), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.CEDI), TTipoParamSP._Default)
-            MySp.Param(New TValue(0), TTipoParamSP._Default)
-            MySp.Param(New TValue(0), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.DiasPromVta), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.TipoSugerido), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.IncluirPedEspecial), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.IncluirDemanda), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.Bonificacion_Cubre_Sugerido), TTipoParamSP._Default)
-            MySp.Param(New TValue(pParam.TipoArticulo), TTipoParamSP._Default)
-            MySp.Param(New TConjuntoString(pParam.Departamentos), TTipoParamSP._Default)
+            MySp.Param(New TConjuntoString(pParam.Casas), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.Sucursal), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.Bodega), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.CEDI), TTipoParamSP.Input)
+            MySp.Param(New TValue(0), TTipoParamSP.Input)
+            MySp.Param(New TValue(0), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.DiasPromVta), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.TipoSugerido), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.IncluirPedEspecial), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.IncluirDemanda), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.Bonificacion_Cubre_Sugerido), TTipoParamSP.Input)
+            MySp.Param(New TValue(pParam.TipoArticulo), TTipoParamSP.Input)
+            MySp.Param(New TConjuntoString(pParam.Departamentos), TTipoParamSP.Input)
             If MySp.Execute Then
                 Me.Clear()
                 ' The result is named "Sugerido" so callers can find it in _Data by name.

@@ -31,12 +31,12 @@ Partial Public Class TPedido
             SP.SpName = "Inv_Pedido_Anular"
             ' The parameters are added by position, so this order must match the stored
             ' procedure's parameter list.
-            SP.Param(New TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Suc_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.CEDI_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Bodega_Cedi), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Pedido_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
-            SP.Param(New TValue(_Cols.Usuario_Anula), WELVAVEX.AccesoDatos.TTipoParamSP.Entrada)
+            SP.Param(New TValue(_Cols.Emp_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Suc_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.CEDI_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Bodega_Cedi), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Pedido_Id), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
+            SP.Param(New TValue(_Cols.Usuario_Anula), WELVAVEX.AccesoDatos.TTipoParamSP.Input)
 
             If Not SP.Execute() Then
                 MENSAJES.Metodos.Save_Msg(Me, SP.MSG_Error, "Anular")

@@ -138,7 +138,7 @@ Partial Public Class TPedido
             ' Codes listed as equivalents are resolved to their main Articulo_Id before any
             ' lookup. This must run before the existence, supplier and stock checks, which all
             ' join on Articulo_Id.
-            Dim JoinEquivale As New TJoin(TTipoJoin.Join, "Articulo_Equivalente", "B")
+            Dim JoinEquivale As New TJoin(TTipoJoin.Inner, "Articulo_Equivalente", "B")
             JoinEquivale.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             JoinEquivale.Where(New TField("B", "Equivalente_Id"), OperadoresFiltros.Igual, New TField("A", "Cod_Articulo"))
 
@@ -151,7 +151,7 @@ Partial Public Class TPedido
             If sqlEquivale.Execute = False Then Throw New Exception(sqlEquivale.MSG_Error)
             sqlEquivale = Nothing
 
-            Dim Join1 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
+            Dim Join1 As New TJoin(TTipoJoin.Left, "Articulo", "B")
             Join1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join1.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
@@ -165,7 +165,7 @@ Partial Public Class TPedido
             If SqlNoExiste.Execute = False Then Throw New Exception(SqlNoExiste.MSG_Error)
             SqlNoExiste = Nothing
 
-            Dim Join2 As New TJoin(TTipoJoin.LeftJoin, "Articulo_Info", "B")
+            Dim Join2 As New TJoin(TTipoJoin.Left, "Articulo_Info", "B")
             Join2.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join2.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
@@ -179,7 +179,7 @@ Partial Public Class TPedido
             If SqlSerExterno.Execute = False Then Throw New Exception(SqlSerExterno.MSG_Error)
             SqlSerExterno = Nothing
 
-            Dim Join3 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
+            Dim Join3 As New TJoin(TTipoJoin.Left, "Articulo", "B")
             Join3.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join3.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
@@ -195,7 +195,7 @@ Partial Public Class TPedido
 
             ' The article must be available (AxPA_Disponible = 1) from the selected supplier and
             ' agency.
-            Dim Join4 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Proveedor_Agencia", "B")
+            Dim Join4 As New TJoin(TTipoJoin.Left, "Articulo_x_Proveedor_Agencia", "B")
             Join4.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join4.Where(New TField("B", "Prov_id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
             Join4.Where(New TField("B", "Agencia_id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
@@ -214,7 +214,7 @@ Partial Public Class TPedido
 
 
             If Param.Cadena = Tabla_Id Then
-                Dim Join77 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "B")
+                Dim Join77 As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "B")
                 Join77.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join77.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
                 Join77.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
@@ -230,7 +230,7 @@ Partial Public Class TPedido
                 SqlNoPerteneceCedi = Nothing
             End If
 
-            Dim Join5 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "B")
+            Dim Join5 As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B")
             Join5.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join5.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
             Join5.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.BodegaCEDI))
@@ -252,7 +252,7 @@ Partial Public Class TPedido
                 ' 30 committed gives 90.
                 Dim Expresion As New TExpOperation(New TField("B", "AxB_Existencia"), OperacionExp.Resta, New TField("B", "AxB_Comprometido"))
 
-                Dim JoinEx As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "B")
+                Dim JoinEx As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "B")
                 JoinEx.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 JoinEx.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
                 JoinEx.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.BodegaCEDI))
@@ -278,7 +278,7 @@ Partial Public Class TPedido
                 SqlSuficientesExis = Nothing
             End If
 
-            Dim Join6 As New TJoin(TTipoJoin.Join, "Articulo_x_Compra", "B")
+            Dim Join6 As New TJoin(TTipoJoin.Inner, "Articulo_x_Compra", "B")
             Join6.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             Join6.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
             Join6.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Bodega))
@@ -302,7 +302,7 @@ Partial Public Class TPedido
             ' flagged, while 3.00 becomes 3 and passes. Unlike the other checks, this one does not
             ' require MsgError to be empty, so a failing row gets this message in place of any
             ' earlier one. Rows whose Permite_Decimales is still NULL never match.
-            SqlDecimal.Where(New TCast(New TField("Cantidad"), TypeField.Entero), OperadoresFiltros.Distinto, New TField("Cantidad"))
+            SqlDecimal.Where(New TCast(New TField("Cantidad"), TypeField.Int), OperadoresFiltros.Diferente, New TField("Cantidad"))
             SqlDecimal.Where(New TField("Permite_Decimales"), OperadoresFiltros.Igual, New TValue(0))
             If SqlDecimal.Execute = False Then Throw New Exception(SqlDecimal.MSG_Error)
             SqlDecimal = Nothing
@@ -354,7 +354,7 @@ Partial Public Class TPedido
             SqlErrorSinStock.Selected(New TField("T", "Articulo_Id", "Articulo"))
             SqlErrorSinStock.Selected(New TField("T", "MsgError", "Descripcion_Error"))
             SqlErrorSinStock.From(New TFrom(Temp_PedidoCedi, "T"))
-            SqlErrorSinStock.Where(New TField("MsgError"), OperadoresFiltros.Distinto, New TValue(""))
+            SqlErrorSinStock.Where(New TField("MsgError"), OperadoresFiltros.Diferente, New TValue(""))
             If SqlErrorSinStock.Open AndAlso SqlErrorSinStock.Data.Rows.Count > 0 Then
                 SqlErrorSinStock.Data.TableName = "Error"
                 _Data.Tables.Add(SqlErrorSinStock.Data)
@@ -363,37 +363,37 @@ Partial Public Class TPedido
 
             ' The detail lines are built only when no row failed a check.
             If _Data.Tables.Contains("Error") = False Then
-                Dim Join7 As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
+                Dim Join7 As New TJoin(TTipoJoin.Left, "Articulo", "B")
                 Join7.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join7.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Dim Join8 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "F")
+                Dim Join8 As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "F")
                 Join8.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join8.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
                 Join8.Where(New TField("F", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.BodegaCEDI))
                 Join8.Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Dim Join9 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Compra", "AxC")
+                Dim Join9 As New TJoin(TTipoJoin.Left, "Articulo_x_Compra", "AxC")
                 Join9.Where(New TField("AxC", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join9.Where(New TField("AxC", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
                 Join9.Where(New TField("AxC", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(Param.Bodega))
                 Join9.Where(New TField("AxC", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 Join9.Where(New TField("AxC", "AxC_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
-                Dim Join10 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Bodega", "AxB")
+                Dim Join10 As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB")
                 Join10.Where(New TField("AxB", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
                 Join10.Where(New TField("AxB", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxC", "Suc_Id"))
                 Join10.Where(New TField("AxB", "Bodega_Id"), OperadoresFiltros.Igual, New TField("AxC", "Bodega_Id"))
                 Join10.Where(New TField("AxB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxC", "Articulo_Id"))
 
-                Dim Join11 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Proveedor_Agencia", "C")
+                Dim Join11 As New TJoin(TTipoJoin.Left, "Articulo_x_Proveedor_Agencia", "C")
                 Join11.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join11.Where(New TField("C", "Prov_id"), OperadoresFiltros.Igual, New TValue(Param.Proveedor))
                 Join11.Where(New TField("C", "Agencia_id"), OperadoresFiltros.Igual, New TValue(Param.Agencia))
                 Join11.Where(New TField("C", "AxPA_Disponible"), OperadoresFiltros.Igual, New TValue(1))
                 Join11.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-                Dim Join12 As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Sucursal", "AxS")
+                Dim Join12 As New TJoin(TTipoJoin.Left, "Articulo_x_Sucursal", "AxS")
                 Join12.Where(New TField("AxS", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
                 Join12.Where(New TField("AxS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.CEDI))
                 Join12.Where(New TField("AxS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))

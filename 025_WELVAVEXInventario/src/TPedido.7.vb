@@ -59,10 +59,10 @@ Partial Public Class TPedido
             _Cols.CEDI_Id = dRow.Item("CEDI_Id")
             _Cols.Pedido_Id = dRow.Item("Pedido_Id")
 
-            Dim Join_AxC As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Compra ", "B", True)
-            Join_AxC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("B", "Emp_Id"))
-            Join_AxC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TField("B", "Suc_Id"))
-            Join_AxC.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Equal, New TField("B", "Articulo_Id"))
+            Dim Join_AxC As New TJoin(TTipoJoin.Inner, "Articulo_x_Compra ", "B", True)
+            Join_AxC.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Join_AxC.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            Join_AxC.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             ' The maximum is AxC_Rotacion_Maximo when AxC_Rotacion_Dias is 0, otherwise
             ' AxC_Rotacion_Maximo * AxC_Promedio_Diario. For example, 30 and 4 give 120, or
@@ -70,7 +70,7 @@ Partial Public Class TPedido
             Dim Case_Maximo As New TCase(New TField("AxC_Rotacion_Dias"), New TField("", "AxC_Rotacion_Maximo * AxC_Promedio_Diario"), "[Máximo]")
             Case_Maximo.AddWhen(New TValue(0), New TField("", "AxC_Rotacion_Maximo"))
 
-            Dim Convert_Max As New TCast(Case_Maximo, TypeField.Numerico)
+            Dim Convert_Max As New TCast(Case_Maximo, TypeField.Float)
 
 
             ' A NULL in any term makes the sum NULL, and ISNUMERIC of NULL is 0, so the
@@ -80,21 +80,21 @@ Partial Public Class TPedido
             Dim Query_Validar_Maximo As New TQuery(_Transaccion.Conexion)
             Query_Validar_Maximo.Selected(New TField("A", "Articulo_Id", "Articulo"))
 
-            Query_Validar_Maximo.Selected(New TConcat(New TValue("La suma de las existencias más la cantidad pedida es de"), New TConcat(New TCast(Cast_Cantidad_Existencia, TypeField.Cadena), New TConcat(New TValue("y supera el parámetro máximo el cual es de"), New TConcat(New TCast(Convert_Max, TypeField.Cadena), New TValue(""), " "), " "), " "), "Descripcion_Error", " "))
+            Query_Validar_Maximo.Selected(New TConcat(New TValue("La suma de las existencias más la cantidad pedida es de"), New TConcat(New TCast(Cast_Cantidad_Existencia, TypeField.Varchar), New TConcat(New TValue("y supera el parámetro máximo el cual es de"), New TConcat(New TCast(Convert_Max, TypeField.Varchar), New TValue(""), " "), " "), " "), "Descripcion_Error", " "))
             Query_Validar_Maximo.From(New TFrom("Pedido_Detalle", "A", True))
             Query_Validar_Maximo.From(Join_AxC)
-            Query_Validar_Maximo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            Query_Validar_Maximo.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            Query_Validar_Maximo.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Pedido_Id))
+            Query_Validar_Maximo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query_Validar_Maximo.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Query_Validar_Maximo.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
             ' Bodega_Cedi must already hold the order's warehouse. Unlike the other keys, it
             ' is not read from the header row here.
-            Query_Validar_Maximo.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Cedi))
+            Query_Validar_Maximo.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Cedi))
             ' The condition is split across both fields so that, joined by the equal sign, it
             ' reads "total > case when AxC_Rotacion_Dias = 0 then AxC_Rotacion_Maximo else
             ' AxC_Rotacion_Maximo * AxC_Promedio_Diario end". Only items over their maximum
             ' are returned.
             Query_Validar_Maximo.Where(New TField("", "AxC_Existencia_Total + AxC_Transito + Detalle_Cantidad > case when AxC_Rotacion_Dias "),
-                                       OperadoresFiltros.Equal, New TField(" 0 then AxC_Rotacion_Maximo else AxC_Rotacion_Maximo * AxC_Promedio_Diario end"))
+                                       OperadoresFiltros.Igual, New TField(" 0 then AxC_Rotacion_Maximo else AxC_Rotacion_Maximo * AxC_Promedio_Diario end"))
 
             If Query_Validar_Maximo.Open() Then
 
@@ -146,25 +146,25 @@ Partial Public Class TPedido
             _Cols.Pedido_Id = dRow.Item("Pedido_Id")
             _Cols.Bodega_Cedi = dRow.Item("Bodega_CEDI")
 
-            Dim Join_AxB As New TJoin(TTipoJoin.InnerJoin, "Articulo_x_Bodega", "B", True)
-            Join_AxB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("B", "Emp_Id"))
-            Join_AxB.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Equal, New TField("B", "Articulo_Id"))
+            Dim Join_AxB As New TJoin(TTipoJoin.Inner, "Articulo_x_Bodega", "B", True)
+            Join_AxB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            Join_AxB.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             Dim Col_Cantidad_Cola As TQuery = New TQuery(_Transaccion.Conexion())
             Col_Cantidad_Cola.From(New TFrom("Inv_Cola_Comprometido", "C", True))
             Col_Cantidad_Cola.Selected(New TField("C", "Articulo_Id", "Articulo_Id"))
             Col_Cantidad_Cola.Selected(New TSum(New TField("C", "Cola_Cantidad", "Cola_Cantidad"), "Cola_Cantidad"))
-            Col_Cantidad_Cola.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
+            Col_Cantidad_Cola.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             ' Queued commitments belong to the distribution center, so its CEDI_Id is matched
             ' against Suc_Id.
-            Col_Cantidad_Cola.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.CEDI_Id))
-            Col_Cantidad_Cola.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Cedi))
+            Col_Cantidad_Cola.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Col_Cantidad_Cola.Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Cedi))
             Col_Cantidad_Cola.GroupBy("C", "Articulo_Id")
 
             ' A left join keeps items with no queued quantity, and IsNull below turns their
             ' missing sum into 0.
-            Dim Join_Col As New TJoin(TTipoJoin.LeftJoin, Col_Cantidad_Cola, "C")
-            Join_Col.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Equal, New TField("C", "Articulo_Id"))
+            Dim Join_Col As New TJoin(TTipoJoin.Left, Col_Cantidad_Cola, "C")
+            Join_Col.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             Dim Validar_Disponible As TQuery = New TQuery(_Transaccion.Conexion())
             Validar_Disponible.Selected(New TField("A", "Articulo_Id", "Articulo"))
@@ -174,15 +174,15 @@ Partial Public Class TPedido
             Validar_Disponible.From(New TFrom("Pedido_Detalle", "A", True))
             Validar_Disponible.From(Join_AxB)
             Validar_Disponible.From(Join_Col)
-            Validar_Disponible.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-            Validar_Disponible.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
-            Validar_Disponible.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Pedido_Id))
-            Validar_Disponible.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.CEDI_Id))
-            Validar_Disponible.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Bodega_Cedi))
+            Validar_Disponible.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Validar_Disponible.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            Validar_Disponible.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            Validar_Disponible.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            Validar_Disponible.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Bodega_Cedi))
 
             ' For example, existence 50 minus committed 10 leaves 40. An order of 30 plus 15
             ' already queued is 45, so the item is reported.
-            Validar_Disponible.Where(New TField("", "AxB_Existencia - AxB_Comprometido"), OperadoresFiltros.Less, New TField("", "A.Detalle_Cantidad + IsNull(C.Cola_Cantidad,0)"))
+            Validar_Disponible.Where(New TField("", "AxB_Existencia - AxB_Comprometido"), OperadoresFiltros.Menor, New TField("", "A.Detalle_Cantidad + IsNull(C.Cola_Cantidad,0)"))
 
             If Validar_Disponible.Open() Then
                 _Eof = False
@@ -270,8 +270,8 @@ Partial Public Class TPedido
 
         tmp.Selected(New TMax(New TField("A", "Pedido_Id"), "Maximo"))
         tmp.From(New TFrom("Pedido_Encabezado", "A", True))
-        tmp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        tmp.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
+        tmp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        tmp.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
         ' If either query fails to open, its table is ignored without error.
         If tmp.Open Then
             If Not IsDBNull(tmp.Data.Rows(0).Item("Maximo")) Then nextNumber = tmp.Data.Rows(0).Item("Maximo") + 1
@@ -281,8 +281,8 @@ Partial Public Class TPedido
 
         tmp.Selected(New TMax(New TField("A", "Pedido_Id"), "Maximo"))
         tmp.From(New TFrom("Pedido_Encabezado_Historico", "A", True))
-        tmp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Emp_Id))
-        tmp.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TValue(_Cols.Suc_Id))
+        tmp.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+        tmp.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
         If tmp.Open Then
             If Not IsDBNull(tmp.Data.Rows(0).Item("Maximo")) Then
                 If nextNumber < tmp.Data.Rows(0).Item("Maximo") + 1 Then nextNumber = tmp.Data.Rows(0).Item("Maximo") + 1

@@ -145,7 +145,7 @@ Partial Public Class TPedido
 	Public Function Detalle_Lista_Entrada_Inventario() As Boolean
 		Try
 
-			Dim join As New TJoin(TTipoJoin.LeftJoin, "Articulo_Imagenes", "I", True)
+			Dim join As New TJoin(TTipoJoin.Left, "Articulo_Imagenes", "I", True)
 			join.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 			join.Where(New TField("I", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_id"))
 			join.Where(New TField("I", "Imagen_Principal"), OperadoresFiltros.Igual, New TValue(1))
@@ -181,7 +181,7 @@ Partial Public Class TPedido
 			' An empty Estado means no filter. Otherwise, lines whose Detalle_Estado equals Estado
 			' are excluded rather than selected.
 			If _Cols.Estado <> "" Then
-				Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Distinto, New TValue(_Cols.Estado))
+				Query.Where(New TField("A", "Detalle_Estado"), OperadoresFiltros.Diferente, New TValue(_Cols.Estado))
 			End If
 
 			If Query.Open Then

@@ -217,10 +217,10 @@ Public Class TPedidoEspecial
 
             ' Parameters are passed by position in this order: company, supplier set, date from,
             ' date to.
-            S.Param(New TValue(pParam.Empresa), TTipoParamSP.Entrada)
-            S.Param(New TConjuntoString(pParam.Proveedor), TTipoParamSP.Entrada)
-            S.Param(New TValue(pParam.FechaDesde), TTipoParamSP.Entrada)
-            S.Param(New TValue(pParam.FechaHasta), TTipoParamSP.Entrada)
+            S.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+            S.Param(New TConjuntoString(pParam.Proveedor), TTipoParamSP.Input)
+            S.Param(New TValue(pParam.FechaDesde), TTipoParamSP.Input)
+            S.Param(New TValue(pParam.FechaHasta), TTipoParamSP.Input)
 
             If S.Execute = False Then
                 Save_Msg(Me, S.MSG_Error, "ListXProveedor")
@@ -427,8 +427,8 @@ Public Class TPedidoEspecial
             End If
             ' Both ends of the range are inclusive. Pedido_Fecha_Crea carries a time of day, so a
             ' FechaHasta at midnight leaves out orders created later that day.
-            sql.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.mayorIgual, New TValue(pParam.FechaDesde))
-            sql.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.menorIgual, New TValue(pParam.FechaHasta))
+            sql.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
+            sql.Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(pParam.FechaHasta))
 
             sql.OrdenBy("A", "Pedido_Id", TipoOrden.DESCENDENTE)
 
@@ -463,8 +463,8 @@ Public Class TPedidoEspecial
 
             ' Left joins keep orders that have no lines or no matching customer. Their quantity
             ' sum or Cliente_Nombre comes back null.
-            Dim vDetalle As New TJoin(TTipoJoin.Izquierda, "INV_Pedidos_Esp_Detalle", "D", True)
-            Dim vCliente As New TJoin(TTipoJoin.Izquierda, "Cliente", "B", True)
+            Dim vDetalle As New TJoin(TTipoJoin.Left, "INV_Pedidos_Esp_Detalle", "D", True)
+            Dim vCliente As New TJoin(TTipoJoin.Left, "Cliente", "B", True)
 
             vDetalle.Where(New TField("D", "Emp_Id"), OperadoresFiltros.igual, New TField("A", "Emp_Id"))
             vDetalle.Where(New TField("D", "Suc_Id"), OperadoresFiltros.igual, New TField("A", "Suc_Id"))

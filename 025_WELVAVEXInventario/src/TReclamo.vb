@@ -165,8 +165,8 @@ Public Class TReclamo
             End With
 
 
-            Dim expOpCosto As New TExpOperation(New TField("IR", "Costo_Unitario"), OperacionExp.Multiplicacion, New TField("IR", "Cantidad_Reclamo"), "Costo_Total")
-            Dim expOpPrecio As New TExpOperation(New TField("IR", "Precio_Unitario"), OperacionExp.Multiplicacion, New TField("IR", "Cantidad_Reclamo"), "Precio_Total")
+            Dim expOpCosto As New TExpOperation(New TField("IR", "Costo_Unitario"), OperacionExp.Mult, New TField("IR", "Cantidad_Reclamo"), "Costo_Total")
+            Dim expOpPrecio As New TExpOperation(New TField("IR", "Precio_Unitario"), OperacionExp.Mult, New TField("IR", "Cantidad_Reclamo"), "Precio_Total")
 
             ' Inner joins drop any line whose article, creating user, branches, warehouses or
             ' reason has no matching row. Only the solving user is a left join, so unresolved
@@ -302,26 +302,26 @@ Public Class TReclamo
                 End If
             End If
 
-            query.Where(New TField("IR", "Fecha"), OperadoresFiltros.MayorOIgualQue, New TValue(pParam.FechaDesde))
+            query.Where(New TField("IR", "Fecha"), OperadoresFiltros.MayorOIgual, New TValue(pParam.FechaDesde))
             ' Adding one day and using "less than" includes the whole end day, with any time
             ' of day.
-            query.Where(New TField("IR", "Fecha"), OperadoresFiltros.MenorQue, New TValue(pParam.FechaHasta.AddDays(1)))
+            query.Where(New TField("IR", "Fecha"), OperadoresFiltros.Menor, New TValue(pParam.FechaHasta.AddDays(1)))
             ' "TO" means all states. When the list is seen from the destination branch, only
             ' applied and resolved lines are shown.
             If pParam.Estado <> "TO" Then
-                query.Where(New TField("IR", "Estado"), OperadoresFiltros.In, New TConjuntoString(pParam.Estado))
+                query.Where(New TField("IR", "Estado"), OperadoresFiltros.En, New TConjuntoString(pParam.Estado))
             Else
                 If pParam.Sucursal_Destino > 0 Then
                     ' The inner quote-comma-quote splits this single string into the two codes
                     ' AP and RE.
-                    query.Where(New TField("IR", "Estado"), OperadoresFiltros.In, New TConjuntoString("AP','RE"))
+                    query.Where(New TField("IR", "Estado"), OperadoresFiltros.En, New TConjuntoString("AP','RE"))
                 End If
             End If
 
 
             ' One search text is matched against the article id, name and main code joined
             ' together, so it can hit any of the three.
-            If Not String.IsNullOrEmpty(pParam.Articulo) Then query.Where(New TField("", "IR.Articulo_Id + A.Articulo_Nombre + A.Articulo_Codigo_Principal"), OperadoresFiltros.Contiene, New TConjunto(pParam.Articulo))
+            If Not String.IsNullOrEmpty(pParam.Articulo) Then query.Where(New TField("", "IR.Articulo_Id + A.Articulo_Nombre + A.Articulo_Codigo_Principal"), OperadoresFiltros.Parecido, New TConjunto(pParam.Articulo))
 
             If query.Open Then
                 ' An empty result still returns True, with Eof set. Col is cleared so it holds

@@ -336,8 +336,8 @@ Public Class TGuiaTransportistaEncabezado
             ' Both bounds are inclusive and apply to the creation timestamp, not to the departure
             ' or arrival dates.
             If Param.Filtrar_x_Fecha Then
-                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
-                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(Param.FechaHasta))
+                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
             End If
 
             ' Zero or a negative number means no filter on guide number.
@@ -406,8 +406,8 @@ Public Class TGuiaTransportistaEncabezado
             Selec.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
 
             If Param.Filtrar_x_Fecha Then
-                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.Mayor_Igual, New TValue(Param.FechaDesde))
-                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.Menor_Igual, New TValue(Param.FechaHasta))
+                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+                Selec.Where(New TField("A", "Guia_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
             End If
 
             If Param.GuiaCliente > 0 Then
@@ -418,7 +418,7 @@ Public Class TGuiaTransportistaEncabezado
                 ' Param.Estado is a comma-separated list of status codes, quoted or not, turned
                 ' into an IN set. For example, "AP, 'TR'" becomes 'AP', 'TR'. Consultar instead
                 ' compares Estado as a single exact value.
-                Selec.Where(New TField("A", "Guia_Estado"), OperadoresFiltros.Contenido_En, New TConjunto(ListaTexto(Param.Estado)))
+                Selec.Where(New TField("A", "Guia_Estado"), OperadoresFiltros.En, New TConjunto(ListaTexto(Param.Estado)))
             End If
 
             If Param.Cliente > 0 Then
@@ -438,7 +438,7 @@ Public Class TGuiaTransportistaEncabezado
                     SelecB.From(New TFrom("Inv_Guia_Transportista_Detalle", "A", True))
                     SelecB.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Fila.Item("Emp_Id")))
                     SelecB.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Fila.Item("Suc_Id")))
-                    SelecB.Where(New TField("A", "Guia_Id"), OperadoresFiltros.No_Igual, New TValue(Param.Guia))
+                    SelecB.Where(New TField("A", "Guia_Id"), OperadoresFiltros.Diferente, New TValue(Param.Guia))
                     SelecB.Where(New TField("A", "Detalle_Guia_Cliente"), OperadoresFiltros.Igual, New TValue(Fila.Item("Guia_Cliente")))
                     If SelecB.Open Then
                         If SelecB.RowCount = 0 Then
@@ -486,7 +486,7 @@ Public Class TGuiaTransportistaEncabezado
             Upd.SetValue("Guia_Usuario_Imprime", New TValue(Param.Usuario))
             Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Upd.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-            Upd.Where(New TField("Guia_Id"), OperadoresFiltros.Contenido_En, New TConjunto(ListaNumeros(Param.Guias)))
+            Upd.Where(New TField("Guia_Id"), OperadoresFiltros.En, New TConjunto(ListaNumeros(Param.Guias)))
             If Not Upd.Execute Then
                 Throw New Exception(Upd.MSG_Error)
             End If
@@ -544,14 +544,14 @@ Public Class TGuiaTransportistaEncabezado
 
             Selec.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Selec.Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-            Selec.Where(New TField("E", "Guia_Id"), OperadoresFiltros.Contenido_En, New TConjunto(ListaNumeros(Param.Guias)))
+            Selec.Where(New TField("E", "Guia_Id"), OperadoresFiltros.En, New TConjunto(ListaNumeros(Param.Guias)))
 
             ' Sorting by guide and then Detalle_Id keeps each guide's lines together and in saved
             ' order.
-            Selec.OrdenBy("E", "Emp_Id", TipoOrden.ASC)
-            Selec.OrdenBy("E", "Suc_Id", TipoOrden.ASC)
-            Selec.OrdenBy("E", "Guia_Id", TipoOrden.ASC)
-            Selec.OrdenBy("D", "Detalle_Id", TipoOrden.ASC)
+            Selec.OrdenBy("E", "Emp_Id", TipoOrden.Ascendente)
+            Selec.OrdenBy("E", "Suc_Id", TipoOrden.Ascendente)
+            Selec.OrdenBy("E", "Guia_Id", TipoOrden.Ascendente)
+            Selec.OrdenBy("D", "Detalle_Id", TipoOrden.Ascendente)
 
             If Selec.Open Then
                 Clear()
@@ -651,9 +651,9 @@ Public Class TGuiaTransportistaEncabezado
 
             Selec.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             Selec.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
-            Selec.Where(New TField("A", "Guia_Estado"), OperadoresFiltros.Contenido_En, New TConjunto("'AP', 'IM'"))
+            Selec.Where(New TField("A", "Guia_Estado"), OperadoresFiltros.En, New TConjunto("'AP', 'IM'"))
             Selec.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TValue(Param.Cliente))
-            Selec.Where(New TField("C", "Guia_Estado"), OperadoresFiltros.Contenido_En, New TConjunto("'TR'"))
+            Selec.Where(New TField("C", "Guia_Estado"), OperadoresFiltros.En, New TConjunto("'TR'"))
 
             If Selec.Open Then
                 Clear()

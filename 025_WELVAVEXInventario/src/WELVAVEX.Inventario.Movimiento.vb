@@ -114,10 +114,10 @@ Partial Public Class TMovimiento
 
             ' Parameters are passed by position, so this order (company, branch, warehouse,
             ' movement) must match the procedure's parameter list.
-            mSql.Param(New TValue(pParam.Empresa), TTipoParamSP.Entrada)
-            mSql.Param(New TValue(pParam.Sucursal), TTipoParamSP.Entrada)
-            mSql.Param(New TValue(pParam.Bodega), TTipoParamSP.Entrada)
-            mSql.Param(New TValue(pParam.Id), TTipoParamSP.Entrada)
+            mSql.Param(New TValue(pParam.Empresa), TTipoParamSP.Input)
+            mSql.Param(New TValue(pParam.Sucursal), TTipoParamSP.Input)
+            mSql.Param(New TValue(pParam.Bodega), TTipoParamSP.Input)
+            mSql.Param(New TValue(pParam.Id), TTipoParamSP.Input)
             If Not mSql.Execute Then
                 Call WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, mSql.MSG_Error, "VerificarDisponible")
                 Me._MsgError = mSql.MSG_Error

@@ -40,13 +40,13 @@ namespace WELVAVEX.Planillas
 				q.SetValue("Centro_Costo3", new TValue(Cols.Centro_Costo3)); 
 				q.SetValue("Centro_Costo4", new TValue(Cols.Centro_Costo4)); 
 				q.SetValue("Centro_Costo5", new TValue(Cols.Centro_Costo5));  
-				q.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-				q.Where(new TField("Area"), OperadoresFiltros._Igual, new TValue(Cols.Area));
-				q.Where(new TField("Depto"), OperadoresFiltros._Igual, new TValue(Cols.Depto));
-				q.Where(new TField("Seccion"), OperadoresFiltros._Igual, new TValue(Cols.Seccion));
+				q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+				q.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+				q.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+				q.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
 				// The office key is Empresa, Area, Depto, Seccion and id together. All five must
 				// match, so only the loaded record is affected.
-				q.Where(new TField("id"), OperadoresFiltros._Igual, new TValue(Cols.id));
+				q.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
 				if ( ! q.Execute() )
 				{
 					WELVAVEX.Mensajes.Metodos.Save_Msg(this, q.MSG_Error, "Modificar");
@@ -70,11 +70,11 @@ namespace WELVAVEX.Planillas
 				bool Result = true;
 				var q = new TDelete(_Transaccion.Conexion);
 				q.Table = "PL_Oficinas";
-				q.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-				q.Where(new TField("Area"), OperadoresFiltros._Igual, new TValue(Cols.Area));
-				q.Where(new TField("Depto"), OperadoresFiltros._Igual, new TValue(Cols.Depto));
-				q.Where(new TField("Seccion"), OperadoresFiltros._Igual, new TValue(Cols.Seccion));
-				q.Where(new TField("id"), OperadoresFiltros._Igual, new TValue(Cols.id));
+				q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+				q.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+				q.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+				q.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+				q.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
 				if ( ! q.Execute() )
 				{
 					WELVAVEX.Mensajes.Metodos.Save_Msg(this, q.MSG_Error, "Eliminar");
@@ -112,11 +112,11 @@ namespace WELVAVEX.Planillas
 				q.Selected(new TField("A", "Centro_Costo4")); 
 				q.Selected(new TField("A", "Centro_Costo5"));  
 				q.From(new TFrom("PL_Oficinas", "A", true));
-				q.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-				q.Where(new TField("A", "Area"), OperadoresFiltros._Igual, new TValue(Cols.Area));
-				q.Where(new TField("A", "Depto"), OperadoresFiltros._Igual, new TValue(Cols.Depto));
-				q.Where(new TField("A", "Seccion"), OperadoresFiltros._Igual, new TValue(Cols.Seccion));
-				q.Where(new TField("A", "id"), OperadoresFiltros._Igual, new TValue(Cols.id));
+				q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+				q.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+				q.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+				q.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+				q.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TValue(Cols.id));
 				if ( q.Open() )
 				{
 					// An empty result counts as failure. MsgError is then given the query's own
@@ -225,29 +225,29 @@ namespace WELVAVEX.Planillas
 					// key is left at 0, all offices are returned.
 					if ( pParam.Empresa > 0 )
 					{
-						q.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
+						q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
 					}
 					if ( pParam.Area > 0 )
 					{
-						q.Where(new TField("A", "Area"), OperadoresFiltros._Igual, new TValue(pParam.Area));
+						q.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
 					}
 					if ( pParam.Depto > 0 )
 					{
-						q.Where(new TField("A", "Depto"), OperadoresFiltros._Igual, new TValue(pParam.Depto));
+						q.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
 					}
 					if ( pParam.Seccion > 0 )
 					{
-						q.Where(new TField("A", "Seccion"), OperadoresFiltros._Igual, new TValue(pParam.Seccion));
+						q.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
 					}
 					if ( pParam.Id > 0 )
 					{
-						q.Where(new TField("A", "id"), OperadoresFiltros._Igual, new TValue(pParam.Id));
+						q.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
 					}
 					// The non-short-circuit & evaluates both sides. A null Descripcion is still
 					// harmless here, because comparing a null string with "" is false.
 					if ( pParam.Descripcion != null & pParam.Descripcion != "")
 					{
-						q.Where(new TField("A", "Descripcion"), OperadoresFiltros._Igual, new TValue(pParam.Descripcion));
+						q.Where(new TField("A", "Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
 					}  
 					q.OrdenBy("A", "Descripcion");
 					if ( q.Open() )
@@ -338,8 +338,8 @@ namespace WELVAVEX.Planillas
 				q.SpName = "PL_ConsecutivoWeb";
 				// The sequence is kept per company and per counter name, so each Empresa numbers
 				// its offices separately.
-				q.Param(new TValue(Cols.Empresa), TTipoParamSP._Integer); 
-				q.Param(new TValue("Cont_Oficinas"), TTipoParamSP._Integer);
+				q.Param(new TValue(Cols.Empresa), TTipoParamSP.Input); 
+				q.Param(new TValue("Cont_Oficinas"), TTipoParamSP.Input);
 				if (q.Execute())
 				{
 					q.Data.TableName = "Consecutivo";
@@ -397,7 +397,7 @@ namespace WELVAVEX.Planillas
 				q.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 				// Only codigo identifies the row, so the update touches at most one country if
 				// codigo is unique.
-				q.Where(new TField("codigo"), OperadoresFiltros._Igual, new TValue(Cols.codigo));
+				q.Where(new TField("codigo"), OperadoresFiltros.Igual, new TValue(Cols.codigo));
 				if ( ! q.Execute() )
 				{
 					WELVAVEX.Mensajes.Metodos.Save_Msg(this, q.MSG_Error, "Modificar");
@@ -421,7 +421,7 @@ namespace WELVAVEX.Planillas
 				bool Result = true;
 				var q = new TDelete(_Transaccion.Conexion);
 				q.Table = "Pl_Pais";
-				q.Where(new TField("codigo"), OperadoresFiltros._Igual, new TValue(Cols.codigo));
+				q.Where(new TField("codigo"), OperadoresFiltros.Igual, new TValue(Cols.codigo));
 				if ( ! q.Execute() )
 				{
 					WELVAVEX.Mensajes.Metodos.Save_Msg(this, q.MSG_Error, "Eliminar");
@@ -448,7 +448,7 @@ namespace WELVAVEX.Planillas
 				q.Selected(new TField("A", "Usuario_Modifica"));
 				q.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
 				q.From(new TFrom("Pl_Pais", "A", true));
-				q.Where(new TField("A", "codigo"), OperadoresFiltros._Igual, new TValue(Cols.codigo));
+				q.Where(new TField("A", "codigo"), OperadoresFiltros.Igual, new TValue(Cols.codigo));
 				if ( q.Open() )
 				{
 					if (q.RowCount>0)
@@ -526,11 +526,11 @@ namespace WELVAVEX.Planillas
 					// unfiltered.
 					if ( pParam.Numero != null & pParam.Numero != "")
 					{
-						q.Where(new TField("A", "codigo"), OperadoresFiltros._Igual, new TValue(pParam.Numero));
+						q.Where(new TField("A", "codigo"), OperadoresFiltros.Igual, new TValue(pParam.Numero));
 					}
 					if ( pParam.Descripcion != null & pParam.Descripcion != "")
 					{
-						q.Where(new TField("A", "nombre"), OperadoresFiltros._Igual, new TValue(pParam.Descripcion));
+						q.Where(new TField("A", "nombre"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
 					}  
 					q.OrdenBy("A", "nombre");
 					if ( q.Open() )

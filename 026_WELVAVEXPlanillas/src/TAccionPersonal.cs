@@ -46,7 +46,7 @@ namespace WELVAVEX.Planillas
                 TQuery Query = new TQuery(_Transaccion.Conexion);
                 Query.Selected(new TField("E", "Nombre"));
                 Query.From(new TFrom("Empresas", "E"));
-                Query.Where(new TField("E", "id"), OperadoresFiltros._Igual, new TValue(empresa_id));
+                Query.Where(new TField("E", "id"), OperadoresFiltros.Igual, new TValue(empresa_id));
 
                 if (Query.Open())
                 {
@@ -117,9 +117,9 @@ namespace WELVAVEX.Planillas
                 // This is a left join, but the WHERE conditions on AP columns below reject the
                 // null-extended rows. An employee with no matching action therefore yields no row
                 // at all.
-                TJoin Join = new TJoin(TTipoJoin._Left, "RH_AccionPersonal", "AP");
-                Join.Where(new TField("AP", "empresa"), OperadoresFiltros._Igual, new TField("I", "empresa"));
-                Join.Where(new TField("AP", "empleado"), OperadoresFiltros._Igual, new TField("I", "empleado"));
+                TJoin Join = new TJoin(TTipoJoin.Left, "RH_AccionPersonal", "AP");
+                Join.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                Join.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
 
                 Query.Selected(new TField("I", "Empleado"));
                 Query.Selected(new TField("I", "Empresa"));
@@ -139,25 +139,25 @@ namespace WELVAVEX.Planillas
 
                 Query.From(new TFrom("Pl_Empleados", "I"));
                 Query.From(Join);
-                Query.Where(new TField("I", "empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query.Where(new TField("I", "empleado"), OperadoresFiltros._Igual, new TValue(empleado_id));
+                Query.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query.Where(new TField("I", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
 
                 // An empty Tipo means no type filter. Any other value must match the code exactly.
                 if (Tipo != "")
                 {
-                    Query.Where(new TField("AP", "Tipo"), OperadoresFiltros._Igual, new TValue(Tipo));
+                    Query.Where(new TField("AP", "Tipo"), OperadoresFiltros.Igual, new TValue(Tipo));
                 }
 
-                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros._Mayor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
-                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros._Menor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
+                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros.MayorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
+                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros.MenorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
                 // Rows with Estado "N" are left out of this list.
-                Query.Where(new TField("AP", "Estado"), OperadoresFiltros._Distinto, new TValue("N"));
+                Query.Where(new TField("AP", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
 
                 // Reuses the alias AP for the periodic header, so the shared filters and field
                 // names below keep the same shape as the first arm.
-                TJoin Join1 = new TJoin(TTipoJoin._Left, "RH_AccionPeriodicoEncabezado", "AP");
-                Join1.Where(new TField("AP", "empresa"), OperadoresFiltros._Igual, new TField("I", "empresa"));
-                Join1.Where(new TField("AP", "empleado"), OperadoresFiltros._Igual, new TField("I", "empleado"));
+                TJoin Join1 = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoEncabezado", "AP");
+                Join1.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                Join1.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
 
                 TCase AccionPersonal1 = new TCase(new TField("AP", "TipoAccion"), new TValue("No Determinada"), "Tipos");
                 AccionPersonal1.AddWhen(new TValue("IC"), new TValue("Inclusión"));
@@ -194,20 +194,20 @@ namespace WELVAVEX.Planillas
                 Query1.From(new TFrom("Pl_Empleados", "I"));
                 Query1.From(Join1);
                 
-                Query1.Where(new TField("I", "empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query1.Where(new TField("I", "empleado"), OperadoresFiltros._Igual, new TValue(empleado_id));
+                Query1.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query1.Where(new TField("I", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
 
                 if (Tipo != "")
                 {
-                    Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros._Igual, new TValue(Tipo));
+                    Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros.Igual, new TValue(Tipo));
                 }
 
-                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros._Mayor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
-                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros._Menor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
-                Query1.Where(new TField("AP", "Estado"), OperadoresFiltros._Distinto, new TValue("N"));
+                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros.MayorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
+                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros.MenorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
+                Query1.Where(new TField("AP", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
                 // HNL rows of the periodic header are excluded from this list, even though the
                 // CASE above has a label for them.
-                Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros._Distinto, new TValue("HNL"));
+                Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros.Diferente, new TValue("HNL"));
 
                 // Agregando las consultas a la Unión
                 Union.AddSql(Query);
@@ -305,16 +305,16 @@ namespace WELVAVEX.Planillas
                 AccionPersonal.AddWhen(new TValue("HNL"), new TValue("Rebajo de horas"));
                 AccionPersonal.AddWhen(new TValue("CE"), new TValue("Cese Personal"));
 
-                TJoin Join = new TJoin(TTipoJoin._Left, "RH_AccionPersonal", "AP");
-                Join.Where(new TField("AP", "empresa"), OperadoresFiltros._Igual, new TField("E", "empresa"));
-                Join.Where(new TField("AP", "empleado"), OperadoresFiltros._Igual, new TField("E", "empleado"));
+                TJoin Join = new TJoin(TTipoJoin.Left, "RH_AccionPersonal", "AP");
+                Join.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("E", "empresa"));
+                Join.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("E", "empleado"));
 
                 // Inner join on the full key (Empresa, Empleado, Numero). Only single actions with
                 // a matching RH_Cese row reach this arm.
-                TJoin Join2 = new TJoin(TTipoJoin._Inner, "RH_Cese", "CS");
-                Join2.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TField("CS", "Empresa"));
-                Join2.Where(new TField("AP", "Empleado"), OperadoresFiltros._Igual, new TField("CS", "Empleado"));
-                Join2.Where(new TField("AP", "Numero"), OperadoresFiltros._Igual, new TField("CS", "Numero"));
+                TJoin Join2 = new TJoin(TTipoJoin.Inner, "RH_Cese", "CS");
+                Join2.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TField("CS", "Empresa"));
+                Join2.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TField("CS", "Empleado"));
+                Join2.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TField("CS", "Numero"));
 
                 Query.Selected(new TField("E", "Empleado"));
                 Query.Selected(new TField("E", "Empresa"));
@@ -334,32 +334,32 @@ namespace WELVAVEX.Planillas
                 Query.From(new TFrom("Pl_Empleados", "E"));
                 Query.From(Join);
                 Query.From(Join2);
-                Query.Where(new TField("E", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query.Where(new TField("E", "Empleado"), OperadoresFiltros._Null, null);
-                Query.Where(new TField("AP", "Numero"), OperadoresFiltros._Null, null);
+                Query.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query.Where(new TField("E", "Empleado"), OperadoresFiltros.Es_Nulo, null);
+                Query.Where(new TField("AP", "Numero"), OperadoresFiltros.Es_Nulo, null);
                 
-                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros._Mayor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
-                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros._Menor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
+                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros.MayorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
+                Query.Where(new TField("AP", "Fecha"), OperadoresFiltros.MenorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
                 // In this arm the action state comes from the header table AP. In the periodic arm
                 // it comes from the detail table AD.
-                Query.Where(new TField("AP", "Estado"), OperadoresFiltros._Igual, new TValue(estadoAP));
-                Query.Where(new TField("E", "Estado"), OperadoresFiltros._Igual, new TValue(estadoEmp));
+                Query.Where(new TField("AP", "Estado"), OperadoresFiltros.Igual, new TValue(estadoAP));
+                Query.Where(new TField("E", "Estado"), OperadoresFiltros.Igual, new TValue(estadoEmp));
                 // "TOD" is the sentinel for all types; any other value filters by exact code.
                 if (pTipoAccion != "TOD")
                 {
-                    Query.Where(new TField("AP", "Tipo"), OperadoresFiltros._Igual, new TValue(pTipoAccion));
+                    Query.Where(new TField("AP", "Tipo"), OperadoresFiltros.Igual, new TValue(pTipoAccion));
                 }
 
-                TJoin Join1 = new TJoin(TTipoJoin._Left, "RH_AccionPeriodicoEncabezado", "AP");
-                Join1.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TField("E", "Empresa"));
-                Join1.Where(new TField("AP", "Empleado"), OperadoresFiltros._Igual, new TField("E", "Empleado"));
+                TJoin Join1 = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoEncabezado", "AP");
+                Join1.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Join1.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 // Detail rows match the header on the full key. One header with several details
                 // produces one row per detail before the UNION.
-                TJoin Join2a = new TJoin(TTipoJoin._Left, "RH_AccionPeriodicoDetalle", "AD");
-                Join2a.Where(new TField("AD", "Empresa"), OperadoresFiltros._Igual, new TField("AP", "Empresa"));
-                Join2a.Where(new TField("AD", "Empleado"), OperadoresFiltros._Igual, new TField("AP", "Empleado"));
-                Join2a.Where(new TField("AD", "Numero"), OperadoresFiltros._Igual, new TField("AP", "Numero"));
+                TJoin Join2a = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoDetalle", "AD");
+                Join2a.Where(new TField("AD", "Empresa"), OperadoresFiltros.Igual, new TField("AP", "Empresa"));
+                Join2a.Where(new TField("AD", "Empleado"), OperadoresFiltros.Igual, new TField("AP", "Empleado"));
+                Join2a.Where(new TField("AD", "Numero"), OperadoresFiltros.Igual, new TField("AP", "Numero"));
 
                 TCase AccionPersonal1 = new TCase(new TField("AP", "TipoAccion"), new TValue("No Determinada"), "AccionPersonal");
                 AccionPersonal1.AddWhen(new TValue("IC"), new TValue("Inclusión"));
@@ -394,25 +394,25 @@ namespace WELVAVEX.Planillas
                 Query1.From(new TFrom("Pl_Empleados", "E"));
                 Query1.From(Join1);
                 Query1.From(Join2a);                
-                Query1.Where(new TField("E", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query1.Where(new TField("E", "Empleado"), OperadoresFiltros._Null, null);
-                Query1.Where(new TField("AP", "Numero"), OperadoresFiltros._Null, null);
+                Query1.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query1.Where(new TField("E", "Empleado"), OperadoresFiltros.Es_Nulo, null);
+                Query1.Where(new TField("AP", "Numero"), OperadoresFiltros.Es_Nulo, null);
 
-                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros._Mayor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
-                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros._Menor_Igual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
+                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros.MayorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Desde)));
+                Query1.Where(new TField("AP", "Fecha"), OperadoresFiltros.MenorOIgual, new TValue(string.Format("{0:yyyyMMdd}", Hasta)));
                 // The periodic arm filters state on the detail row, so a header counts when any of
                 // its details has the requested state.
-                Query1.Where(new TField("AD", "Estado"), OperadoresFiltros._Igual, new TValue(estadoAP));
-                Query1.Where(new TField("E", "Estado"), OperadoresFiltros._Igual, new TValue(estadoEmp));
+                Query1.Where(new TField("AD", "Estado"), OperadoresFiltros.Igual, new TValue(estadoAP));
+                Query1.Where(new TField("E", "Estado"), OperadoresFiltros.Igual, new TValue(estadoEmp));
                 if (pTipoAccion != "TOD")
                 {
-                    Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros._Igual, new TValue(pTipoAccion));
+                    Query1.Where(new TField("AP", "TipoAccion"), OperadoresFiltros.Igual, new TValue(pTipoAccion));
                 }
                 // The sort names the NomCompleto alias, which both arms define through the same
                 // TConcat. A rename in one arm would have to be made in both.
-                Query1.OrdenBy("", "NomCompleto", TipoOrden._Ascending);
-                Query1.OrdenBy("AP", "Tipo", TipoOrden._Ascending);
-                Query1.OrdenBy("", "Fecha", TipoOrden._Ascending);
+                Query1.OrdenBy("", "NomCompleto", TipoOrden.Ascendente);
+                Query1.OrdenBy("AP", "Tipo", TipoOrden.Ascendente);
+                Query1.OrdenBy("", "Fecha", TipoOrden.Ascendente);
 
                 // Agregando las consultas a la Unión
                 Union.AddSql(Query);
@@ -503,44 +503,44 @@ namespace WELVAVEX.Planillas
                 // For VA, PE, IN and SU the label carries the header number and the count of
                 // active detail rows. For example, Numero 12 with 3 details gives "Vacaciones
                 // #12(3)". Each TConcat joins its two parts with the third argument as separator.
-                AccionPersonal.AddWhen(new TValue("VA"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Vacaciones"), new TCast(new TField("AP", "Numero"), TypeField.T_String), " #"), new TValue("("), ""),
-                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.T_String), ""), new TValue(")"), ""));
-                AccionPersonal.AddWhen(new TValue("PE"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Permiso"), new TCast(new TField("AP", "Numero"), TypeField.T_String), " #"), new TValue("("), ""),
-                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.T_String), ""), new TValue(")"), ""));
+                AccionPersonal.AddWhen(new TValue("VA"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Vacaciones"), new TCast(new TField("AP", "Numero"), TypeField.Varchar), " #"), new TValue("("), ""),
+                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.Varchar), ""), new TValue(")"), ""));
+                AccionPersonal.AddWhen(new TValue("PE"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Permiso"), new TCast(new TField("AP", "Numero"), TypeField.Varchar), " #"), new TValue("("), ""),
+                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.Varchar), ""), new TValue(")"), ""));
                 AccionPersonal.AddWhen(new TValue("EX"), new TValue("Liquidación"));
-                AccionPersonal.AddWhen(new TValue("IN"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Incapacidad"), new TCast(new TField("AP", "Numero"), TypeField.T_String), " #"), new TValue("("), ""),
-                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.T_String), ""), new TValue(")"), ""));
+                AccionPersonal.AddWhen(new TValue("IN"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Incapacidad"), new TCast(new TField("AP", "Numero"), TypeField.Varchar), " #"), new TValue("("), ""),
+                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.Varchar), ""), new TValue(")"), ""));
                 AccionPersonal.AddWhen(new TValue("TRA"), new TValue("Traslado"));
                 AccionPersonal.AddWhen(new TValue("AM"), new TValue("Amonestación"));
-                AccionPersonal.AddWhen(new TValue("SU"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Suspención"), new TCast(new TField("AP", "Numero"), TypeField.T_String), " #"), new TValue("("), ""),
-                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.T_String), ""), new TValue(")"), ""));
+                AccionPersonal.AddWhen(new TValue("SU"), new TConcat(new TConcat(new TConcat(new TConcat(new TValue("Suspención"), new TCast(new TField("AP", "Numero"), TypeField.Varchar), " #"), new TValue("("), ""),
+                    new TCast(new TCount(new TField("AP", "TipoAccion")), TypeField.Varchar), ""), new TValue(")"), ""));
                 AccionPersonal.AddWhen(new TValue("OTR"), new TValue("Informativa"));
                 AccionPersonal.AddWhen(new TValue("REC"), new TValue("Recargos"));
                 AccionPersonal.AddWhen(new TValue("HNL"), new TValue("Rebajo de horas"));
                 AccionPersonal.AddWhen(new TValue("CE"), new TValue("Cese Personal"));
 
-                TJoin Join = new TJoin(TTipoJoin._Left, "RH_AccionPeriodicoEncabezado", "AP");
-                Join.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TField("I", "Empresa"));
-                Join.Where(new TField("AP", "Empleado"), OperadoresFiltros._Igual, new TField("I", "Empleado"));
+                TJoin Join = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoEncabezado", "AP");
+                Join.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                Join.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TField("I", "Empleado"));
 
-                TJoin Join1 = new TJoin(TTipoJoin._Left, "RH_AccionPeriodicoDetalle", "AD");
-                Join1.Where(new TField("AD", "Empresa"), OperadoresFiltros._Igual, new TField("AP", "Empresa"));
-                Join1.Where(new TField("AD", "Empleado"), OperadoresFiltros._Igual, new TField("AP", "Empleado"));
-                Join1.Where(new TField("AD", "Numero"), OperadoresFiltros._Igual, new TField("AP", "Numero"));
+                TJoin Join1 = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoDetalle", "AD");
+                Join1.Where(new TField("AD", "Empresa"), OperadoresFiltros.Igual, new TField("AP", "Empresa"));
+                Join1.Where(new TField("AD", "Empleado"), OperadoresFiltros.Igual, new TField("AP", "Empleado"));
+                Join1.Where(new TField("AD", "Numero"), OperadoresFiltros.Igual, new TField("AP", "Numero"));
 
                 Query.Selected(AccionPersonal);
                 Query.From(new TFrom("Pl_Empleados", "I"));
                 Query.From(Join);
                 Query.From(Join1);
-                Query.Where(new TField("I", "Empresa"), OperadoresFiltros._Igual, new TValue(Empresa));
-                Query.Where(new TField("I", "Empleado"), OperadoresFiltros._Igual, new TValue(Empleado));
-                Query.Where(new TField("AP", "Numero"), OperadoresFiltros._Null, null);
+                Query.Where(new TField("I", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                Query.Where(new TField("I", "Empleado"), OperadoresFiltros.Igual, new TValue(Empleado));
+                Query.Where(new TField("AP", "Numero"), OperadoresFiltros.Es_Nulo, null);
                 // Keeps actions whose end date is on or after Fecha, given as an eight-digit
                 // yyyyMMdd string.
-                Query.Where(new TField("AP", "Hasta"), OperadoresFiltros._Mayor_Igual, new TValue(Fecha.ToString("yyyyMMdd")));
+                Query.Where(new TField("AP", "Hasta"), OperadoresFiltros.MayorOIgual, new TValue(Fecha.ToString("yyyyMMdd")));
                 // Only detail rows in state "A" take part, so the count in the label counts only
                 // those.
-                Query.Where(new TField("AD", "Estado"), OperadoresFiltros._Igual, new TValue("A"));
+                Query.Where(new TField("AD", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
 
                 // Needed because the CASE uses COUNT. Grouping by type and number gives one label
                 // per header, with the count of its detail rows.
@@ -610,16 +610,16 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("AP", "Fecha"));
 
                 Query.From(new TFrom("RH_AccionPersonal", "AP"));
-                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
+                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
                 // Tipo is handed to TConjunto to build the IN list, so it can carry more than one
                 // code in the form TConjunto expects.
-                Query.Where(new TField("AP", "Tipo"), OperadoresFiltros._In, new TConjunto(Tipo));
+                Query.Where(new TField("AP", "Tipo"), OperadoresFiltros.En, new TConjunto(Tipo));
                 // Raw SQL expression with an empty alias. It refers to Fecha unqualified, which
                 // works because RH_AccionPersonal is the only table in FROM.
-                Query.Where(new TField("", "Month(Fecha)"), OperadoresFiltros._Igual, new TValue(Mes));
-                Query.Where(new TField("", "Year(Fecha)"), OperadoresFiltros._Igual, new TValue(Ano));
+                Query.Where(new TField("", "Month(Fecha)"), OperadoresFiltros.Igual, new TValue(Mes));
+                Query.Where(new TField("", "Year(Fecha)"), OperadoresFiltros.Igual, new TValue(Ano));
                 // The char state is sent as a one-character string.
-                Query.Where(new TField("AP", "Estado"), OperadoresFiltros._Igual, new TValue(Estado.ToString()));
+                Query.Where(new TField("AP", "Estado"), OperadoresFiltros.Igual, new TValue(Estado.ToString()));
 
                 if (Query.Open())
                 {
@@ -677,12 +677,12 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("AP", "Fecha"));
 
                 Query.From(new TFrom("RH_AccionPersonal", "AP"));
-                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query.Where(new TField("AP", "Empleado"), OperadoresFiltros._Igual, new TValue(Empleado));
-                Query.Where(new TField("", "Month(Fecha)"), OperadoresFiltros._Igual, new TValue(Mes));
-                Query.Where(new TField("", "Year(Fecha)"), OperadoresFiltros._Igual, new TValue(Ano));
+                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TValue(Empleado));
+                Query.Where(new TField("", "Month(Fecha)"), OperadoresFiltros.Igual, new TValue(Mes));
+                Query.Where(new TField("", "Year(Fecha)"), OperadoresFiltros.Igual, new TValue(Ano));
                 // Passed as a char value, while similar filters elsewhere pass a string.
-                Query.Where(new TField("AP", "Estado"), OperadoresFiltros._Igual, new TValue('A'));
+                Query.Where(new TField("AP", "Estado"), OperadoresFiltros.Igual, new TValue('A'));
 
                 if (Query.Open())
                 {
@@ -740,10 +740,10 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("AP", "Fecha"));
 
                 Query.From(new TFrom("RH_AccionPersonal", "AP"));
-                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query.Where(new TField("AP", "Empleado"), OperadoresFiltros._Igual, new TValue(Empleado));
-                Query.Where(new TField("AP", "Estado"), OperadoresFiltros._Distinto, new TValue("N"));
-                Query.Where(new TField("AP", "Tipo"), OperadoresFiltros._Igual, new TValue("CE"));
+                Query.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TValue(Empleado));
+                Query.Where(new TField("AP", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
+                Query.Where(new TField("AP", "Tipo"), OperadoresFiltros.Igual, new TValue("CE"));
 
                 if (Query.Open())
                 {
@@ -792,9 +792,9 @@ namespace WELVAVEX.Planillas
             Boolean result = false;
             try
             {
-                TJoin Join = new TJoin(TTipoJoin._Left, "Pl_Empleados", "B");
-                Join.Where(new TField("B", "Empresa"), OperadoresFiltros._Igual, new TField("A", "Empresa"));
-                Join.Where(new TField("B", "Empleado"), OperadoresFiltros._Igual, new TField("A", "Empleado"));
+                TJoin Join = new TJoin(TTipoJoin.Left, "Pl_Empleados", "B");
+                Join.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Join.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 TQuery Query = new TQuery(_Transaccion.Conexion);
                 Query.Selected(new TConcat(new TConcat(new TTrim(new TField("B", "Apellido1")), new TTrim(new TField("B", "Apellido2")), " "),
@@ -812,15 +812,15 @@ namespace WELVAVEX.Planillas
                 
                 Query.From(new TFrom("RH_AccionPersonal", "A"));
                 Query.From(Join);
-                Query.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(empresa_id));
-                Query.Where(new TField("A", "Tipo"), OperadoresFiltros._In, new TConjunto(Tipo));
-                Query.Where(new TField("B", "Empleado"), OperadoresFiltros._Null, null);
-                Query.Where(new TField("A", "Numero"), OperadoresFiltros._Null, null);
-                Query.Where(new TField("A", "Estado"), OperadoresFiltros._Igual, new TValue("A"));
+                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                Query.Where(new TField("A", "Tipo"), OperadoresFiltros.En, new TConjunto(Tipo));
+                Query.Where(new TField("B", "Empleado"), OperadoresFiltros.Es_Nulo, null);
+                Query.Where(new TField("A", "Numero"), OperadoresFiltros.Es_Nulo, null);
+                Query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
 
                 // Newest first; rows on the same date are ordered by full name.
-                Query.OrdenBy(new TField("A", "Fecha"), TipoOrden._Descending);
-                Query.OrdenBy(new TField("NomCompleto"), TipoOrden._Ascending);
+                Query.OrdenBy(new TField("A", "Fecha"), TipoOrden.Descendente);
+                Query.OrdenBy(new TField("NomCompleto"), TipoOrden.Ascendente);
 
                 if(Query.Open())
                 {
@@ -888,9 +888,9 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("A", "TipoAccionInformativa"));
 
                 Query.From(new TFrom("RH_AccionPersonal", "A"));
-                Query.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(cols.Empresa));
-                Query.Where(new TField("A", "Empleado"), OperadoresFiltros._Igual, new TValue(cols.Empleado_id));
-                Query.Where(new TField("A", "Numero"), OperadoresFiltros._Igual, new TValue(cols.Numero));
+                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                Query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado_id));
+                Query.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(cols.Numero));
 
                 if (Query.Open())
                 {
@@ -958,9 +958,9 @@ namespace WELVAVEX.Planillas
                 Update.SetValue("TipoAccionInformativa", new TValue(cols.TipoAccionInformativa));
                 Update.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 Update.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                Update.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(cols.Empresa));
-                Update.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(cols.Empleado_id));
-                Update.Where(new TField("Numero"), OperadoresFiltros._Igual, new TValue(cols.Numero));
+                Update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                Update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado_id));
+                Update.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(cols.Numero));
 
                 if (!Update.Execute())
                 {
@@ -992,9 +992,9 @@ namespace WELVAVEX.Planillas
                 Update.SetValue("Estado", new TValue(cols.Estado));
                 Update.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 Update.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                Update.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(cols.Empresa));
-                Update.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(cols.Empleado_id));
-                Update.Where(new TField("Numero"), OperadoresFiltros._Igual, new TValue(cols.Numero));
+                Update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                Update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado_id));
+                Update.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(cols.Numero));
 
                 if (!Update.Execute())
                 {
@@ -1025,9 +1025,9 @@ namespace WELVAVEX.Planillas
                 Update.SetValue("Estado", new TValue(cols.Estado));
                 Update.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 Update.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                Update.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(cols.Empresa));
-                Update.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(cols.Empleado_id));
-                Update.Where(new TField("Numero"), OperadoresFiltros._Igual, new TValue(cols.Numero));
+                Update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                Update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado_id));
+                Update.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(cols.Numero));
 
                 if (!Update.Execute())
                 {
@@ -1103,9 +1103,9 @@ namespace WELVAVEX.Planillas
                 Boolean resultado = true;
                 TDelete Eliminar = new TDelete(_Transaccion.Conexion);
                 Eliminar.Table = "RH_AccionPersonal";
-                Eliminar.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(cols.Empresa));
-                Eliminar.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(cols.Empleado_id));
-                Eliminar.Where(new TField("Numero"), OperadoresFiltros._Igual, new TValue(cols.Numero));
+                Eliminar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                Eliminar.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado_id));
+                Eliminar.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(cols.Numero));
 
                 if (!Eliminar.Execute())
                 {
@@ -1136,8 +1136,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure Query = new TStoreProcedure(_Transaccion.Conexion);
                 Query.ResultData = true;
                 Query.SpName = "PL_ConsecutivoWeb";
-                Query.Param(new TValue(999999), TTipoParamSP._Input);
-                Query.Param(new TValue("AccionP"), TTipoParamSP._Input);
+                Query.Param(new TValue(999999), TTipoParamSP.Input);
+                Query.Param(new TValue("AccionP"), TTipoParamSP.Input);
 
                 if (Query.Execute())
                 {

@@ -42,7 +42,7 @@ namespace WELVAVEX.Planillas
             {
                 // A left join from the detail to its header, on company and id; the filters on
                 // header columns below still drop detail rows with no header.
-                TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "Pl_Encabezado_AdelantoCesantia", "I");
+                TJoin tjHeader = new TJoin(TTipoJoin.Left, "Pl_Encabezado_AdelantoCesantia", "I");
                 tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 tjHeader.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "id"));
 
@@ -104,14 +104,14 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "Pl_Encabezado_AdelantoCesantia", "EA");
+                TJoin tjHeader = new TJoin(TTipoJoin.Left, "Pl_Encabezado_AdelantoCesantia", "EA");
                 tjHeader.Where(new TField("EA", "empresa"), OperadoresFiltros.Igual, new TField("DA", "empresa"));
                 tjHeader.Where(new TField("EA", "id"), OperadoresFiltros.Igual, new TField("DA", "id"));
                 // The header must also share the employee's pay type, so a header of another pay
                 // type with the same id does not match.
                 tjHeader.Where(new TField("EA", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("E", "TipoPlanilla"));
 
-                TJoin DetalleAdelantoCesantia = new TJoin(TTipoJoin.LeftJoin, "Pl_AdelantoCesantia", "DA");
+                TJoin DetalleAdelantoCesantia = new TJoin(TTipoJoin.Left, "Pl_AdelantoCesantia", "DA");
                 DetalleAdelantoCesantia.Where(new TField("DA", "empresa"), OperadoresFiltros.Igual, new TField("E", "empresa"));
                 DetalleAdelantoCesantia.Where(new TField("DA", "empleado"), OperadoresFiltros.Igual, new TField("E", "empleado"));
 
@@ -178,7 +178,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin tjHeader = new TJoin(TTipoJoin.RightJoin, "Pl_Encabezado_AdelantoCesantia", "I");
+                TJoin tjHeader = new TJoin(TTipoJoin.Right, "Pl_Encabezado_AdelantoCesantia", "I");
                 tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 tjHeader.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "id"));
 

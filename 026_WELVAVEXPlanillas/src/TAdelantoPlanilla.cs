@@ -41,7 +41,7 @@ namespace WELVAVEX.Planillas
             {
                 // The advance table is left-joined on company, employee and pay type; the
                 // NumNomina filter on it still drops employees with no advance.
-                TJoin tjHeader = new TJoin(TTipoJoin.LeftJoin, "pl_SalarioAdelanto", "A");
+                TJoin tjHeader = new TJoin(TTipoJoin.Left, "pl_SalarioAdelanto", "A");
                 tjHeader.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 tjHeader.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
                 tjHeader.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("I", "TipoPlanilla"));

@@ -274,7 +274,7 @@ namespace WELVAVEX.Planillas
 
                 // The sort is added after the filters, and rows are appended to ColsList without
                 // clearing it, as in Listar.
-                consulta.OrdenBy("A","Descripcion" , TipoOrden.Ascending);
+                consulta.OrdenBy("A","Descripcion" , TipoOrden.Ascendente);
 
                 if (consulta.Open())
                 {

@@ -308,7 +308,7 @@ namespace WELVAVEX.Planillas
                 // included: for 1–15 March the test is FechaCreacion >= Mar 1 and < Mar 16.
                 if (pParam.FechaDesde.Date > new DateTime(1900, 1, 1) && pParam.FechaHasta.Date > new DateTime(1900, 1, 1))
                 {
-                    consulta.Where(new TField("A", "FechaCreacion"), OperadoresFiltros.MayorIgual, new TValue(pParam.FechaDesde));
+                    consulta.Where(new TField("A", "FechaCreacion"), OperadoresFiltros.MayorOIgual, new TValue(pParam.FechaDesde));
                     consulta.Where(new TField("A", "FechaCreacion"), OperadoresFiltros.Menor, new TValue(pParam.FechaHasta.AddDays(1)));
                 }
 
@@ -323,7 +323,7 @@ namespace WELVAVEX.Planillas
                     consulta.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(pParam.Anno));
                 }
 
-                consulta.OrdenBy("A","NumNomina", TipoOrden.Descending);
+                consulta.OrdenBy("A","NumNomina", TipoOrden.Descendente);
 
                 if (consulta.Open())
                 {

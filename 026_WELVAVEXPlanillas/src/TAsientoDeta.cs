@@ -555,7 +555,7 @@ namespace WELVAVEX.Planillas
 
                 // Lines are ordered by Linea so that output appears in entry order. The other list
                 // methods leave the order to the database.
-                Query.OrdenBy(new TField("A", "Linea"), TipoOrden.ASC);
+                Query.OrdenBy(new TField("A", "Linea"), TipoOrden.Ascendente);
 
 
 

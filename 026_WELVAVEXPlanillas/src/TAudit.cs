@@ -176,7 +176,7 @@ namespace WELVAVEX.Planillas
 					tQuery.Where(new TField("A", "UpdateDate"), OperadoresFiltros.Mayor, new TValue(string.Format("{0:yyyyMMdd}", pParam.FechaDesde)));
 					// The upper bound adds one day so the whole last day is included. For example,
 					// FechaHasta 2024-03-10 becomes <= '20240311'.
-					tQuery.Where(new TField("A", "UpdateDate"), OperadoresFiltros.MenorIgual, new TValue(string.Format("{0:yyyyMMdd}", pParam.FechaHasta.AddDays(1))));
+					tQuery.Where(new TField("A", "UpdateDate"), OperadoresFiltros.MenorOIgual, new TValue(string.Format("{0:yyyyMMdd}", pParam.FechaHasta.AddDays(1))));
 				}
 
 				// Newest entries come first. Because AuditID is unique, the later sort keys only

@@ -30,27 +30,27 @@ namespace WELVAVEX.Planillas
                 // All four joins are LEFT, so a location row is listed even when a description
                 // table has no matching entry.
                 TJoin Area = new TJoin(TTipoJoin.Left, "pl_areas", "AR");
-                Area.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("AR", "Id"));
+                Area.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("AR", "Id"));
 
                 // Department, section and office ids are unique only within their parents, so each
                 // join repeats the parent keys. Areas are matched by Id alone.
                 TJoin Depto = new TJoin(TTipoJoin.Left, "pl_departamentos", "DE");
-                Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("DE", "Empresa"));
-                Depto.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("DE", "Area"));
-                Depto.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("DE", "Id"));
+                Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("DE", "Empresa"));
+                Depto.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("DE", "Area"));
+                Depto.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("DE", "Id"));
 
                 TJoin Seccion = new TJoin(TTipoJoin.Left, "pl_secciones", "SE");
-                Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("SE", "Empresa"));
-                Seccion.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("SE", "Area"));
-                Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("SE", "Depto"));
-                Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.oIgual, new TField("SE", "Id"));
+                Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("SE", "Empresa"));
+                Seccion.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("SE", "Area"));
+                Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("SE", "Depto"));
+                Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TField("SE", "Id"));
 
                 TJoin Oficina = new TJoin(TTipoJoin.Left, "pl_oficinas", "O");
-                Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("O", "Empresa"));
-                Oficina.Where(new TField("A", "Area"), OperadoresFiltros.oIgual, new TField("O", "Area"));
-                Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.oIgual, new TField("O", "Depto"));
-                Oficina.Where(new TField("A", "Seccion"), OperadoresFiltros.oIgual, new TField("O", "Seccion"));
-                Oficina.Where(new TField("A", "Oficina"), OperadoresFiltros.oIgual, new TField("O", "id"));
+                Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("O", "Empresa"));
+                Oficina.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("O", "Area"));
+                Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("O", "Depto"));
+                Oficina.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TField("O", "Seccion"));
+                Oficina.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TField("O", "id"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 // The location key joins the four numeric ids with "-". For example, Area 3, Depto
@@ -74,8 +74,8 @@ namespace WELVAVEX.Planillas
                 query.From(Depto);
                 query.From(Seccion);
                 query.From(Oficina);
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(pEmpresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TValue(pEmpleado));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
                 // The sort uses the output alias, so no table prefix is given.
                 query.OrdenBy(new TField("", "Ubicacion_Nombre"));
 
@@ -140,24 +140,24 @@ namespace WELVAVEX.Planillas
                 // Anterior, siguiente and Pendiente are constant placeholders. They exist so the
                 // shared LlenaRegistro finds every column it reads. The INTEGER casts keep
                 // Field<int> from failing on a string value.
-                query.Selected(new TCast(new TValue("0"), TypeField.INTEGER, "Anterior"));
-                query.Selected(new TCast(new TValue("0"), TypeField.INTEGER, "siguiente"));
+                query.Selected(new TCast(new TValue("0"), TypeField.Int, "Anterior"));
+                query.Selected(new TCast(new TValue("0"), TypeField.Int, "siguiente"));
                 query.Selected(new TValue(0, "Pendiente"));
                 query.From(new TFrom("RH_Autogestion", "A", true));
                 query.From(new TFrom("PL_Empleados", "E", true));
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(pEmpresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TValue(pEmpleado));
-                query.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.oMayorIgual, new TValue(pFechaDesde));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                query.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.MayorOIgual, new TValue(pFechaDesde));
                 // The upper bound is "before pFechaHasta plus one day", so requests filed at any
                 // time of day on pFechaHasta are included. For example, an end date of 2/10 keeps
                 // everything earlier than 3/10 00:00.
-                query.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.oMenor,
-                        new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.dDay, ""));
+                query.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.Menor,
+                        new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.DD, ""));
                 // Rows in state "EL" are the ones Delete marks, so they never show in the
                 // employee's own list.
-                query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.oDife, new TValue("EL"));
-                query.Where(new TField("E", "Empresa"), OperadoresFiltros.oIgual, new TField("A", "Empresa"));
-                query.Where(new TField("E", "Empleado"), OperadoresFiltros.oIgual, new TField("A", "Empleado"));
+                query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("EL"));
+                query.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                query.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
                 switch (pTipoSolicitud)
                 {
                     // "TO" means no type filter. Any code not listed falls to default and is
@@ -166,16 +166,16 @@ namespace WELVAVEX.Planillas
                         break;
                     case ("COS"):
                     case ("COL"):
-                        query.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.oIgual, new TValue("CO"));
+                        query.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.Igual, new TValue("CO"));
                         // Both combined codes map to type "CO" plus a subtype built from "C" and
                         // the third character of the code: "COS" gives "CS" and "COL" gives "CL".
-                        query.Where(new TField("A", "Gestion_SubTipo"), OperadoresFiltros.oIgual, new TValue("C" + pTipoSolicitud.Substring(2, 1)));
+                        query.Where(new TField("A", "Gestion_SubTipo"), OperadoresFiltros.Igual, new TValue("C" + pTipoSolicitud.Substring(2, 1)));
                         break;
                     default:
-                        query.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.oIgual, new TValue(pTipoSolicitud));
+                        query.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.Igual, new TValue(pTipoSolicitud));
                         break;
                 }
-                query.OrdenBy(new TField("A", "Gestion_FechaSolicitud"), TipoOrden.Desc);
+                query.OrdenBy(new TField("A", "Gestion_FechaSolicitud"), TipoOrden.Descendente);
                 if (query.Open())
                 {
                     if (query.RowCount > 0)
@@ -311,8 +311,8 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
-                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
-                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
+                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Gestion_id"));
@@ -327,7 +327,7 @@ namespace WELVAVEX.Planillas
                             , new TValue("Módulo RH"), "EmpleadoNombre"));
                 query.From(new TFrom("RH_Autogestion_Aprobaciones", "A", true));
                 query.From(Empleado);
-                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
+                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
                 if (query.Open())
                 {
                     if (query.RowCount > 0)
@@ -375,8 +375,8 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
-                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
-                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
+                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Gestion_id"));
@@ -391,9 +391,9 @@ namespace WELVAVEX.Planillas
                             , new TValue(""), "EmpleadoNombre"));
                 query.From(new TFrom("RH_Autogestion_Aprobaciones", "A", true));
                 query.From(Empleado);
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Empresa));
-                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
-                query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.oIgual, new TValue(Estado));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
+                query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.Igual, new TValue(Estado));
                 if (query.Open())
                 {
                     if (query.RowCount > 0)
@@ -440,15 +440,15 @@ namespace WELVAVEX.Planillas
                 // null DiasVac, SalDia or TipoPlanilla then makes Field<decimal> or Field<int>
                 // throw, and the catch returns only the error item.
                 TJoin Empleado = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
-                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
-                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
+                Empleado.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Empleado.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 TJoin Puesto = new TJoin(TTipoJoin.Left, "PL_Puestos", "P");
-                Puesto.Where(new TField("P", "id"), OperadoresFiltros.oIgual, new TField("E", "Puesto"));
+                Puesto.Where(new TField("P", "id"), OperadoresFiltros.Igual, new TField("E", "Puesto"));
 
                 TJoin Planilla = new TJoin(TTipoJoin.Left, "PL_TipoPlanilla", "TP");
-                Planilla.Where(new TField("E", "TipoPlanilla"), OperadoresFiltros.oIgual, new TField("TP", "TipoPlanilla"));
-                Planilla.Where(new TField("E", "Empresa"), OperadoresFiltros.oIgual, new TField("TP", "Empresa"));
+                Planilla.Where(new TField("E", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("TP", "TipoPlanilla"));
+                Planilla.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("TP", "Empresa"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -479,26 +479,26 @@ namespace WELVAVEX.Planillas
                 query.From(Empleado);
                 query.From(Puesto);
                 query.From(Planilla);
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Empresa));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
                 // An empty Estado means no state filter.
                 if (Estado != string.Empty)
                 {
-                    query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.oIgual, new TValue(Estado));
+                    query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.Igual, new TValue(Estado));
                 }
                 // The period bounds apply to the start date only, formatted as yyyy/MM/dd text. A
                 // request that begins before PeriodoInicial is excluded even if it runs into the
                 // period.
-                query.Where(new TField("A", "Gestion_FechaDesde"), OperadoresFiltros.oMayorIgual, new TValue($"{PeriodoInicial:yyyy/MM/dd}"));
-                query.Where(new TField("A", "Gestion_FechaDesde"), OperadoresFiltros.oMenorIgual, new TValue($"{PeriodoFinal:yyyy/MM/dd}"));
+                query.Where(new TField("A", "Gestion_FechaDesde"), OperadoresFiltros.MayorOIgual, new TValue($"{PeriodoInicial:yyyy/MM/dd}"));
+                query.Where(new TField("A", "Gestion_FechaDesde"), OperadoresFiltros.MenorOIgual, new TValue($"{PeriodoFinal:yyyy/MM/dd}"));
                 // These two OR terms let Tipo "TOD" match every type; any other value must equal
                 // Gestion_Tipo.
-                query.WhereOR(new TField("A", "Gestion_Tipo"), OperadoresFiltros.oIgual, new TValue(Tipo));
-                query.WhereOR(new TValue(Tipo), OperadoresFiltros.oIgual, new TValue("TOD"));
+                query.WhereOR(new TField("A", "Gestion_Tipo"), OperadoresFiltros.Igual, new TValue(Tipo));
+                query.WhereOR(new TValue(Tipo), OperadoresFiltros.Igual, new TValue("TOD"));
                 if (EstadoNoEn != string.Empty)
                 {
                     // EstadoNoEn is handed to TConjunto as the set of states to exclude; an empty
                     // string skips this filter.
-                    query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.oDifeEn, new TConjunto(EstadoNoEn));
+                    query.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.No_En, new TConjunto(EstadoNoEn));
                 }
                 if (query.Open())
                 {
@@ -590,9 +590,9 @@ namespace WELVAVEX.Planillas
                     query.From(new TFrom("RH_Autogestion", "A", true));
                 }
                 query.From(new TFrom("Pl_Empleados", "E", true));
-                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TField("E", "Empresa"));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros.oIgual, new TField("E", "Empleado"));
+                query.Where(new TField("A", "Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 if (query.Open())
                 {
@@ -701,7 +701,7 @@ namespace WELVAVEX.Planillas
                 TUpdate query = new TUpdate(_Transaccion.Conexion);
                 query.Table = "RH_Autogestion";
                 query.SetValue("Gestion_Estado", new TValue("EL"));
-                query.Where(new TField("Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
+                query.Where(new TField("Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
                 if (query.Execute())
                 {
                     result = true;
@@ -767,7 +767,7 @@ namespace WELVAVEX.Planillas
                     }
                     query2.SetValue("Gestion_Estado", new TValue(xEstado));
                     query2.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                    query2.Where(new TField("Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
+                    query2.Where(new TField("Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
                     if (query2.Execute())
                     {
                         result = true;
@@ -805,10 +805,10 @@ namespace WELVAVEX.Planillas
                 TUpdate query = new TUpdate(_Transaccion.Conexion);
                 query.Table = "RH_Autogestion";
                 query.SetValue("Gestion_Estado", new TValue(cols.Gestion_Estado));
-                query.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros.oIgual, new TValue(cols.Empleado));
-                query.Where(new TField("Gestion_id"), OperadoresFiltros.oIgual, new TValue(cols.Gestion_id));
-                query.Where(new TField("Gestion_Tipo"), OperadoresFiltros.oIgual, new TValue(cols.Gestion_Tipo));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
+                query.Where(new TField("Gestion_id"), OperadoresFiltros.Igual, new TValue(cols.Gestion_id));
+                query.Where(new TField("Gestion_Tipo"), OperadoresFiltros.Igual, new TValue(cols.Gestion_Tipo));
                 if (query.Execute())
                 {
                     result = true;
@@ -849,7 +849,7 @@ namespace WELVAVEX.Planillas
                     query2.Table = "RH_Autogestion";
                     query2.SetValue("Gestion_Estado", new TValue(pEstado));
                     query2.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                    query2.Where(new TField("Gestion_id"), OperadoresFiltros.oIgual, new TValue(pGestion_id));
+                    query2.Where(new TField("Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
                     if (query2.Execute())
                     {
                         result = true;
@@ -876,11 +876,11 @@ namespace WELVAVEX.Planillas
                 // includes pending and approved ones.
                 query.Selected(new TSum(new TIsNull(new TField("Gestion_DiasSolicitado"), new TValue("0.0")), "Total"));
                 query.From(new TFrom("RH_Autogestion", true));
-                query.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(pEmpresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros.oIgual, new TValue(pEmpleado));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.oDife, new TValue("FI"));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.oDife, new TValue("RE"));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.oDife, new TValue("EL"));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("FI"));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("RE"));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("EL"));
 
                 if (query.Open())
                 {

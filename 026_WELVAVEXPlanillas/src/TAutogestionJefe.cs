@@ -36,37 +36,37 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Join_Areas = new TJoin(TTipoJoin.LeftJoin, "pl_areas", "AR");
-                Join_Areas.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("AR", "Id"));
+                TJoin Join_Areas = new TJoin(TTipoJoin.Left, "pl_areas", "AR");
+                Join_Areas.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("AR", "Id"));
 
-                TJoin Join_Depto = new TJoin(TTipoJoin.LeftJoin, "pl_departamentos", "DE");
-                Join_Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("DE", "Empresa"));
-                Join_Depto.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("DE", "Area"));
-                Join_Depto.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("DE", "Id"));
+                TJoin Join_Depto = new TJoin(TTipoJoin.Left, "pl_departamentos", "DE");
+                Join_Depto.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("DE", "Empresa"));
+                Join_Depto.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("DE", "Area"));
+                Join_Depto.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("DE", "Id"));
 
 
-                TJoin Join_Seccion = new TJoin(TTipoJoin.LeftJoin, "pl_secciones", "SE");
-                Join_Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("SE", "Empresa"));
-                Join_Seccion.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("SE", "Area"));
-                Join_Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("SE", "Depto"));
-                Join_Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.cIgual, new TField("SE", "Id"));
+                TJoin Join_Seccion = new TJoin(TTipoJoin.Left, "pl_secciones", "SE");
+                Join_Seccion.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("SE", "Empresa"));
+                Join_Seccion.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("SE", "Area"));
+                Join_Seccion.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("SE", "Depto"));
+                Join_Seccion.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TField("SE", "Id"));
 
-                TJoin Join_Oficina = new TJoin(TTipoJoin.LeftJoin, "pl_oficinas", "O");
-                Join_Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("O", "Empresa"));
-                Join_Oficina.Where(new TField("A", "Area"), OperadoresFiltros.cIgual, new TField("O", "Area"));
-                Join_Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.cIgual, new TField("O", "Depto"));
-                Join_Oficina.Where(new TField("A", "Seccion"), OperadoresFiltros.cIgual, new TField("O", "Seccion"));
-                Join_Oficina.Where(new TField("A", "Oficina"), OperadoresFiltros.cIgual, new TField("O", "id"));
+                TJoin Join_Oficina = new TJoin(TTipoJoin.Left, "pl_oficinas", "O");
+                Join_Oficina.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("O", "Empresa"));
+                Join_Oficina.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TField("O", "Area"));
+                Join_Oficina.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TField("O", "Depto"));
+                Join_Oficina.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TField("O", "Seccion"));
+                Join_Oficina.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TField("O", "id"));
 
 
 
                 TQuery Consulta = new TQuery(_Transaccion.Conexion);
                 // This builds the location key as Area-Depto-Seccion-Oficina. For example, 1, 2, 3
                 // and 4 give "1-2-3-4".
-                Consulta.Selected(new TConcat(new TConcat(new TConcat(new TCast(new TField("A", "Area"), TypeField.cString),
-                                    new TCast(new TField("A", "Depto"), TypeField.cString), "-"),
-                                    new TCast(new TField("A", "Seccion"), TypeField.cString), "-"),
-                                    new TCast(new TField("A", "Oficina"), TypeField.cString), "ubicacion_id", "-"));
+                Consulta.Selected(new TConcat(new TConcat(new TConcat(new TCast(new TField("A", "Area"), TypeField.Varchar),
+                                    new TCast(new TField("A", "Depto"), TypeField.Varchar), "-"),
+                                    new TCast(new TField("A", "Seccion"), TypeField.Varchar), "-"),
+                                    new TCast(new TField("A", "Oficina"), TypeField.Varchar), "ubicacion_id", "-"));
 
                 Consulta.Selected(new TField("A", "Empresa"));
                 Consulta.Selected(new TField("A", "Empleado"));
@@ -91,8 +91,8 @@ namespace WELVAVEX.Planillas
                 Consulta.From(Join_Oficina);
 
 
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TValue(pEmpresa));
-                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.cIgual, new TValue(pEmpleado));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
                 Consulta.OrdenBy(new TField("", "Ubicacion_Nombre"));
 
                 // An empty result gives an empty list. A failed query gives a list holding one
@@ -154,10 +154,10 @@ namespace WELVAVEX.Planillas
                 // display each name.
                 Consulta.From(new TFrom("PL_Empleados", "A", true));
 
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TValue(pEmpresa));
-                Consulta.Where(new TField("A", "ReportaAJefe"), OperadoresFiltros.cIgual, new TValue(pEmpleado));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                Consulta.Where(new TField("A", "ReportaAJefe"), OperadoresFiltros.Igual, new TValue(pEmpleado));
                 // Only employees in state "A" are listed as direct reports.
-                Consulta.Where(new TField("A", "Estado"), OperadoresFiltros.cIgual, new TValue("A"));
+                Consulta.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
 
 
                 Consulta.OrdenBy(new TField("", "Empleado"));
@@ -232,33 +232,33 @@ namespace WELVAVEX.Planillas
 
                 // These are constant placeholder columns. They exist only so LlenaRegistro finds
                 // Anterior, siguiente and Pendiente with the types it reads.
-                Consulta.Selected(new TCast(new TValue("0"), TypeField.cInteger, "Anterior"));
-                Consulta.Selected(new TCast(new TValue("0"), TypeField.cInteger, "siguiente"));
+                Consulta.Selected(new TCast(new TValue("0"), TypeField.Int, "Anterior"));
+                Consulta.Selected(new TCast(new TValue("0"), TypeField.Int, "siguiente"));
                 Consulta.Selected(new TValue(0, "Pendiente"));
 
                 Consulta.From(new TFrom("RH_Autogestion_Jefe", "A", true));
                 Consulta.From(new TFrom("PL_Empleados", "E", true));
 
 
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TValue(pEmpresa));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
                 // Only requests addressed to this manager are listed.
-                Consulta.Where(new TField("A", "Empleado_Jefe"), OperadoresFiltros.cIgual, new TValue(pEmpleado));
+                Consulta.Where(new TField("A", "Empleado_Jefe"), OperadoresFiltros.Igual, new TValue(pEmpleado));
 
-                Consulta.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.cMayorIgual, new TValue(pFechaDesde));
+                Consulta.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.MayorOIgual, new TValue(pFechaDesde));
                 // The upper bound is exclusive and set one day past pFechaHasta, so requests
                 // stamped at any time of day on the pFechaHasta day still match, while pFechaDesde
                 // stays inclusive from its start.
-                Consulta.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.cMenorQue, new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.Day, ""));
+                Consulta.Where(new TField("A", "Gestion_FechaSolicitud"), OperadoresFiltros.Menor, new TDateADD(new TValue(pFechaHasta), new TValue(1), PartOfDate.DD, ""));
 
                 // Requests marked "EL" (soft-deleted by Delete) and "AN" never appear in this
                 // list.
-                Consulta.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.cDiferente, new TValue("EL"));
-                Consulta.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.cDiferente, new TValue("AN"));
+                Consulta.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("EL"));
+                Consulta.Where(new TField("A", "Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("AN"));
 
                 // Joining on both company and employee ties each request to exactly one employee
                 // row.
-                Consulta.Where(new TField("E", "Empresa"), OperadoresFiltros.cIgual, new TField("A", "Empresa"));
-                Consulta.Where(new TField("E", "Empleado"), OperadoresFiltros.cIgual, new TField("A", "Empleado"));
+                Consulta.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Consulta.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 switch (pTipoSolicitud)
                 {
@@ -268,16 +268,16 @@ namespace WELVAVEX.Planillas
                         break;
                     case "COS":
                     case "COL":
-                        Consulta.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.cIgual, new TValue("CO"));
+                        Consulta.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.Igual, new TValue("CO"));
                         // "COS" and "COL" both filter on type "CO". The subtype is "C" plus the
                         // third character of the code, so "COL" becomes "CL" and "COS" becomes
                         // "CS".
-                        Consulta.Where(new TField("A", "Gestion_SubTipo"), OperadoresFiltros.cIgual, new TValue("C" + pTipoSolicitud.Substring(2, 1)));
+                        Consulta.Where(new TField("A", "Gestion_SubTipo"), OperadoresFiltros.Igual, new TValue("C" + pTipoSolicitud.Substring(2, 1)));
                         break;
                     // Any other code, including null or empty, is compared directly against
                     // Gestion_Tipo.
                     default:
-                        Consulta.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.cIgual, new TValue(pTipoSolicitud));
+                        Consulta.Where(new TField("A", "Gestion_Tipo"), OperadoresFiltros.Igual, new TValue(pTipoSolicitud));
                         break;
                 }
 
@@ -425,9 +425,9 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin Join_Empleados = new TJoin(TTipoJoin.LeftJoin, "PL_Empleados", "E");
-                Join_Empleados.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("E", "Empresa"));
-                Join_Empleados.Where(new TField("A", "Empleado"), OperadoresFiltros.cIgual, new TField("E", "Empleado"));
+                TJoin Join_Empleados = new TJoin(TTipoJoin.Left, "PL_Empleados", "E");
+                Join_Empleados.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Join_Empleados.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 TQuery Consulta = new TQuery(_Transaccion.Conexion);
                 Consulta.Selected(new TField("A", "Gestion_id"));
@@ -443,7 +443,7 @@ namespace WELVAVEX.Planillas
                 Consulta.From(new TFrom("RH_Autogestion_Jefe_Aprobaciones", "A", true));
                 Consulta.From(Join_Empleados);
 
-                Consulta.Where(new TField("A", "Gestion_id"), OperadoresFiltros.cIgual, new TValue(pGestion_id));
+                Consulta.Where(new TField("A", "Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
 
                 if (Consulta.Open())
                 {
@@ -518,9 +518,9 @@ namespace WELVAVEX.Planillas
                 Consulta.From(new TFrom("Pl_Empleados", "E", true));
 
 
-                Consulta.Where(new TField("A", "Gestion_id"), OperadoresFiltros.cIgual, new TValue(pGestion_id));
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.cIgual, new TField("E", "Empresa"));
-                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.cIgual, new TField("E", "Empleado"));
+                Consulta.Where(new TField("A", "Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
                 if (Consulta.Open())
                 {
@@ -626,7 +626,7 @@ namespace WELVAVEX.Planillas
                 Operacion.SetValue("Gestion_Estado", new TValue("EL"));
                 // This is a soft delete: the row stays in the table with state "EL". List and
                 // ConsultaDiasVacacionesRH both skip that state.
-                Operacion.Where(new TField("Gestion_id"), OperadoresFiltros.cIgual, new TValue(pGestion_id));
+                Operacion.Where(new TField("Gestion_id"), OperadoresFiltros.Igual, new TValue(pGestion_id));
 
                 if (Operacion.Execute())
                 {
@@ -709,13 +709,13 @@ namespace WELVAVEX.Planillas
                 // still yields one row, but its Total is NULL.
                 Consulta.Selected(new TSum(new TIsNull(new TField("Gestion_DiasSolicitado"), new TValue("0.0")), "Total"));
                 Consulta.From(new TFrom("RH_Autogestion_Jefe", true));
-                Consulta.Where(new TField("Empresa"), OperadoresFiltros.cIgual, new TValue(pEmpresa));
-                Consulta.Where(new TField("Empleado"), OperadoresFiltros.cIgual, new TValue(pEmpleado));
+                Consulta.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                Consulta.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
                 // Requests in states "FI", "RE" and "EL" are left out. Every other state,
                 // including pending and approved, counts toward the total.
-                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.cDiferente, new TValue("FI"));
-                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.cDiferente, new TValue("RE"));
-                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.cDiferente, new TValue("EL"));
+                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("FI"));
+                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("RE"));
+                Consulta.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("EL"));
 
                 // If Open fails, no error is recorded and 0 is returned.
                 if (Consulta.Open())

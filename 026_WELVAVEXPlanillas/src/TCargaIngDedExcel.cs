@@ -55,8 +55,8 @@ namespace WELVAVEX.Planillas
                 _Update.SetValue("Estado", new TValue(Cols.Estado));
                 _Update.SetValue("Usuario_aplica", new TValue(Cols.Usuario_aplica));
                 _Update.SetValue("Fecha_Aplica", new TValue(Cols.Fecha_Aplica));
-                _Update.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
-                _Update.Where(new TField("ID"), OperadoresFiltros.oIgual, new TValue(Cols.ID));
+                _Update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Update.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 
                 if (!_Update.Execute())
                 {
@@ -130,8 +130,8 @@ namespace WELVAVEX.Planillas
 
                 _Delete.Table = "PL_CargaIngDed_Excel";
 
-                _Delete.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
-                _Delete.Where(new TField("ID"), OperadoresFiltros.oIgual, new TValue(Cols.ID));
+                _Delete.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Delete.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 
                 if (!_Delete.Execute())
                 {
@@ -170,8 +170,8 @@ namespace WELVAVEX.Planillas
 
                 _Delete.Table = "PL_CargaIngDed_Excel_detalle";
 
-                _Delete.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
-                _Delete.Where(new TField("ID"), OperadoresFiltros.oIgual, new TValue(Cols.ID));
+                _Delete.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Delete.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 
                 if (!_Delete.Execute())
                 {
@@ -222,8 +222,8 @@ namespace WELVAVEX.Planillas
                 _Query.From(new TFrom("PL_CargaIngDed_Excel", "A", true));
 
 
-                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
-                _Query.Where(new TField("A", "ID"), OperadoresFiltros.oIgual, new TValue(Cols.ID));
+                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 
 
                 if (_Query.Open())
@@ -285,17 +285,17 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin _JoinExcelDet = new TJoin(TTipoJoin.Inner, "PL_CargaIngDed_Excel_detalle", "B");
-                _JoinExcelDet.Where(new TField("B", "Empresa"), OperadoresFiltros.oIgual, new TField("A", "Empresa"));
-                _JoinExcelDet.Where(new TField("B", "ID"), OperadoresFiltros.oIgual, new TField("A", "ID"));
+                _JoinExcelDet.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                _JoinExcelDet.Where(new TField("B", "ID"), OperadoresFiltros.Igual, new TField("A", "ID"));
 
                 TJoin _JoinIngDeduccion = new TJoin(TTipoJoin.Inner, "Pl_IngDedTemporales", "C");
-                _JoinIngDeduccion.Where(new TField("C", "Empresa"), OperadoresFiltros.oIgual, new TField("A", "Empresa"));
+                _JoinIngDeduccion.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
 
-                _JoinIngDeduccion.Where(new TField("C", "IngresoDeduccion"), OperadoresFiltros.oIgual, new TField("A", "IngDed"));
-                _JoinIngDeduccion.Where(new TField("C", "Tipo"), OperadoresFiltros.oIgual, new TField("A", "Tipo"));
+                _JoinIngDeduccion.Where(new TField("C", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("A", "IngDed"));
+                _JoinIngDeduccion.Where(new TField("C", "Tipo"), OperadoresFiltros.Igual, new TField("A", "Tipo"));
 
                 // This ties the held item to each detail employee, not just to the company.
-                _JoinIngDeduccion.Where(new TField("C", "Empleado"), OperadoresFiltros.oIgual, new TField("B", "Empleado"));
+                _JoinIngDeduccion.Where(new TField("C", "Empleado"), OperadoresFiltros.Igual, new TField("B", "Empleado"));
 
                 TQuery _Query = new TQuery(_Transaccion.Conexion);
 
@@ -315,8 +315,8 @@ namespace WELVAVEX.Planillas
                 _Query.From(_JoinExcelDet);
                 _Query.From(_JoinIngDeduccion);
 
-                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
-                _Query.Where(new TField("A", "ID"), OperadoresFiltros.oIgual, new TValue(Cols.ID));
+                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 
 
                 if (_Query.Open())
@@ -379,8 +379,8 @@ namespace WELVAVEX.Planillas
 
 
                 TJoin _Join = new TJoin(TTipoJoin.Inner, "PL_Ingresos_Deducciones", "B");
-                _Join.Where(new TField("B", "Empresa"), OperadoresFiltros.oIgual, new TField("A", "Empresa"));
-                _Join.Where(new TField("B", "ID"), OperadoresFiltros.oIgual, new TField("A", "IngDed"));
+                _Join.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                _Join.Where(new TField("B", "ID"), OperadoresFiltros.Igual, new TField("A", "IngDed"));
 
 
                 TQuery _Query = new TQuery(_Transaccion.Conexion);
@@ -400,7 +400,7 @@ namespace WELVAVEX.Planillas
                 _Query.From(new TFrom("PL_CargaIngDed_Excel", "A", true));
                 _Query.From(_Join);
 
-                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
+                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
              
 
 
@@ -465,8 +465,8 @@ namespace WELVAVEX.Planillas
                 // A left join keeps batches whose IngDed has no row in PL_Ingresos_Deducciones,
                 // which the other ListaArchivos overload would leave out.
                 TJoin _Join = new TJoin(TTipoJoin.Left, "PL_Ingresos_Deducciones", "B");
-                _Join.Where(new TField("B", "Empresa"), OperadoresFiltros.oIgual, new TField("A", "Empresa"));
-                _Join.Where(new TField("B", "ID"), OperadoresFiltros.oIgual, new TField("A", "IngDed"));
+                _Join.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                _Join.Where(new TField("B", "ID"), OperadoresFiltros.Igual, new TField("A", "IngDed"));
 
 
                 TQuery _Query = new TQuery(_Transaccion.Conexion);
@@ -487,19 +487,19 @@ namespace WELVAVEX.Planillas
                 _Query.From(new TFrom("PL_CargaIngDed_Excel", "A", true));
                 _Query.From(_Join);
 
-                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(pEmpresa));
-                _Query.Where(new TField("A", "Fecha_crea"), OperadoresFiltros.oMayorIgual, new TValue(pFechaInicio));
-                _Query.Where(new TField("A", "Fecha_crea"), OperadoresFiltros.oMenorIgual, new TValue(pFechaFin));
+                _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                _Query.Where(new TField("A", "Fecha_crea"), OperadoresFiltros.MayorOIgual, new TValue(pFechaInicio));
+                _Query.Where(new TField("A", "Fecha_crea"), OperadoresFiltros.MenorOIgual, new TValue(pFechaFin));
 
                 // These two OR terms form one group: either the row's Estado equals pEstado, or
                 // pEstado itself is -1. The second term compares two constants, so with -1 it is
                 // true for every row and the status filter drops out.
-                _Query.WhereOR(false, true, new TWhere(new TField("A", "Estado"), OperadoresFiltros.oIgual, new TValue(pEstado)));
-                _Query.WhereOR(false, false, new TWhere(new TValue(pEstado), OperadoresFiltros.oIgual, new TValue(-1)));
+                _Query.WhereOR(false, true, new TWhere(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(pEstado)));
+                _Query.WhereOR(false, false, new TWhere(new TValue(pEstado), OperadoresFiltros.Igual, new TValue(-1)));
 
 
 
-                _Query.OrdenBy(new TField("A", "Fecha_crea"), TipoOrden.Desc);
+                _Query.OrdenBy(new TField("A", "Fecha_crea"), TipoOrden.Descendente);
 
 
                 if (_Query.Open())
@@ -718,9 +718,9 @@ namespace WELVAVEX.Planillas
                 _Store.SpName = "PL_ArchivoCargaAplica";
 
 
-                _Store.Param(new TValue(Cols.Empresa), TTipoParamSP.pInput);
-                _Store.Param(new TValue(Cols.ID), TTipoParamSP.pInput);
-                _Store.Param(new TValue(Cols.Usuario_aplica), TTipoParamSP.pInput);
+                _Store.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
+                _Store.Param(new TValue(Cols.ID), TTipoParamSP.Input);
+                _Store.Param(new TValue(Cols.Usuario_aplica), TTipoParamSP.Input);
 
 
                 if (_Store.Execute())
@@ -775,12 +775,12 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(pParam.Empresa));
+                    _Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Id > 0)
                 {
-                    _Query.Where(new TField("A", "ID"), OperadoresFiltros.oIgual, new TValue(pParam.Id));
+                    _Query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
 
 
@@ -907,8 +907,8 @@ namespace WELVAVEX.Planillas
                 _Store.ResultData = true;
                 _Store.SpName = "PL_ConsecutivoWeb";
 
-                _Store.Param(new TValue(Cols.Empresa), TTipoParamSP.pInput);
-                _Store.Param(new TValue("CARGA_EXCEL_INGDED"), TTipoParamSP.pInput);
+                _Store.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
+                _Store.Param(new TValue("CARGA_EXCEL_INGDED"), TTipoParamSP.Input);
 
                 if (_Store.Execute())
                 {

@@ -43,11 +43,11 @@ namespace WELVAVEX.Planillas
 				_query.SetValue("MontoAplica", new TValue(this.Cols.MontoAplica));
 				_query.SetValue("Vigencia", new TValue(this.Cols.Vigencia));
 				//************************************
-				_query.Where(new TField("Empresa"), OperadoresFiltros.Igualado, new TValue(this.Cols.Empresa));
+				_query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
 				// All three key columns are filtered. Dropping one would update every row of the
 				// batch, or every employee with that Cedula.
-				_query.Where(new TField("ID"), OperadoresFiltros.Igualado, new TValue(this.Cols.ID));
-				_query.Where(new TField("Cedula"), OperadoresFiltros.Igualado, new TValue(this.Cols.Cedula));
+				_query.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(this.Cols.ID));
+				_query.Where(new TField("Cedula"), OperadoresFiltros.Igual, new TValue(this.Cols.Cedula));
 				if (!_query.Execute())
 				{// Si la ejecución no es correcta
 					Metodos.Save_Msg(this, _query.MSG_Error, "Modificar");
@@ -76,9 +76,9 @@ namespace WELVAVEX.Planillas
                 TDelete _query = new TDelete(this._Transaccion.Conexion);
                 _query.Table = "PL_CargaIngDed_Excel_detalle";
                 //************************************
-                _query.Where(new TField("Empresa"), OperadoresFiltros.Igualado, new TValue(this.Cols.Empresa));
-                _query.Where(new TField("ID"), OperadoresFiltros.Igualado, new TValue(this.Cols.ID));
-                _query.Where(new TField("Cedula"), OperadoresFiltros.Igualado, new TValue(this.Cols.Cedula));
+                _query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                _query.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(this.Cols.ID));
+                _query.Where(new TField("Cedula"), OperadoresFiltros.Igual, new TValue(this.Cols.Cedula));
                 if (!_query.Execute())
                 {// Si la ejecución no es correcta
                     Metodos.Save_Msg(this, _query.MSG_Error, "Eliminar");
@@ -107,9 +107,9 @@ namespace WELVAVEX.Planillas
                 TDelete _query = new TDelete(this._Transaccion.Conexion);
                 _query.Table = "PL_CargaIngDed_Excel_detalle";
                 //************************************
-                _query.Where(new TField("Empresa"), OperadoresFiltros.Igualado, new TValue(this.Cols.Empresa));
+                _query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
                 // Cedula is left out on purpose. This is the difference from Eliminar.
-                _query.Where(new TField("ID"), OperadoresFiltros.Igualado, new TValue(this.Cols.ID));             
+                _query.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(this.Cols.ID));             
                 if (!_query.Execute())
                 {// Si la ejecución no es correcta
                     Metodos.Save_Msg(this, _query.MSG_Error, "Eliminar");
@@ -147,9 +147,9 @@ namespace WELVAVEX.Planillas
                 _query.Selected(new TField("A", "Vigencia"));
                 _query.From(new TFrom("PL_CargaIngDed_Excel_detalle", "A", true));
 //************************************
-				_query.Where(new TField("A","Empresa"), OperadoresFiltros.Igualado, new TValue(this.Cols.Empresa));
-				_query.Where(new TField("A","ID"), OperadoresFiltros.Igualado, new TValue(this.Cols.ID));
-				_query.Where(new TField("A","Cedula"), OperadoresFiltros.Igualado, new TValue(this.Cols.Cedula));
+				_query.Where(new TField("A","Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+				_query.Where(new TField("A","ID"), OperadoresFiltros.Igual, new TValue(this.Cols.ID));
+				_query.Where(new TField("A","Cedula"), OperadoresFiltros.Igual, new TValue(this.Cols.Cedula));
                 if (_query.Open())
                 {
                     if (_query.RowCount > 0)
@@ -251,24 +251,24 @@ namespace WELVAVEX.Planillas
 //************************************
                 if (pParam.Empresa > 0)
                 {
-				    _query.Where(new TField("A","Empresa"), OperadoresFiltros.Igualado, new TValue(pParam.Empresa));
+				    _query.Where(new TField("A","Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Id > 0)
                 {
-				    _query.Where(new TField("A","ID"), OperadoresFiltros.Igualado, new TValue(pParam.Id));
+				    _query.Where(new TField("A","ID"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 if (pParam.Cedula != null && pParam.Cedula != "")
                 {
-				    _query.Where(new TField("A","Cedula"), OperadoresFiltros.Igualado, new TValue(pParam.Cedula));
+				    _query.Where(new TField("A","Cedula"), OperadoresFiltros.Igual, new TValue(pParam.Cedula));
                 }
                 if (pParam.Nombre != null && pParam.Nombre != "")
                 {
 				    // Nombre is matched exactly, not as a partial match.
-				    _query.Where(new TField("A","Nombre"), OperadoresFiltros.Igualado, new TValue(pParam.Nombre));
+				    _query.Where(new TField("A","Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
                 if (pParam.Empleado > 0)
                 {
-				    _query.Where(new TField("A","Empleado"), OperadoresFiltros.Igualado, new TValue(pParam.Empleado));
+				    _query.Where(new TField("A","Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (_query.Open())
                 {

@@ -44,7 +44,7 @@ namespace WELVAVEX.Planillas
 				_query.SetValue("Usuario_Modifica", new TValue(this.Cols.Usuario_Modifica));
 				_query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 				//************************************
-				_query.Where(new TField("id"), OperadoresFiltros.Igualado, new TValue(this.Cols.id));
+				_query.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(this.Cols.id));
 				if (!_query.Execute())
 				{// Si la ejecución no es correcta
 					Metodos.Save_Msg(this, _query.MSG_Error, "Modificar");
@@ -76,7 +76,7 @@ namespace WELVAVEX.Planillas
                 _query1.SetValue("Usuario_Modifica", new TValue(this.Cols.Usuario_Modifica));
                 _query1.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
                 //************************************
-                _query1.Where(new TField("id"), OperadoresFiltros.Igualado, new TValue(this.Cols.id));
+                _query1.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(this.Cols.id));
                 if (!_query1.Execute())
                 {// Si la ejecución no es correcta
                     Metodos.Save_Msg(this, _query1.MSG_Error, "Modificar del eliminar");
@@ -88,7 +88,7 @@ namespace WELVAVEX.Planillas
                 TDelete _query = new TDelete(this._Transaccion.Conexion);
                 _query.Table = "PL_Categoria";
                 //************************************
-                _query.Where(new TField("id"), OperadoresFiltros.Igualado, new TValue(this.Cols.id));
+                _query.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(this.Cols.id));
                 // If this delete fails after the stamp succeeded, the row stays with the new user
                 // and date. Whether that is undone depends on the caller's transaction.
                 if (!_query.Execute())
@@ -126,7 +126,7 @@ namespace WELVAVEX.Planillas
                 _query.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
                 _query.From(new TFrom("PL_Categoria", "A", true));
 //************************************
-				_query.Where(new TField("A","id"), OperadoresFiltros.Igualado, new TValue(this.Cols.id));
+				_query.Where(new TField("A","id"), OperadoresFiltros.Igual, new TValue(this.Cols.id));
                 if (_query.Open())
                 {
                     if (_query.RowCount > 0)
@@ -231,14 +231,14 @@ namespace WELVAVEX.Planillas
 //************************************
                 if (pParam.Id > 0)
                 {
-				    _query.Where(new TField("A","id"), OperadoresFiltros.Igualado, new TValue(pParam.Id));
+				    _query.Where(new TField("A","id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 if (pParam.Descripcion != null && pParam.Descripcion != "")
                 {
 				    // Descripcion must match exactly.
-				    _query.Where(new TField("A","Descripcion"), OperadoresFiltros.Igualado, new TValue(pParam.Descripcion));
+				    _query.Where(new TField("A","Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
                 }
-				_query.OrdenBy(new TField("A","Descripcion"), TipoOrden.ASC);
+				_query.OrdenBy(new TField("A","Descripcion"), TipoOrden.Ascendente);
                 if (_query.Open())
                 {
                     if (_query.RowCount > 0)
@@ -316,8 +316,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure _query = new TStoreProcedure(this._Transaccion.Conexion);
                 _query.ResultData = true;
                 _query.SpName = "PL_ConsecutivoWeb";
-                _query.Param(new TValue(999999), TTipoParamSP.In);
-                _query.Param(new TValue("CATEGORIA"), TTipoParamSP.In);
+                _query.Param(new TValue(999999), TTipoParamSP.Input);
+                _query.Param(new TValue("CATEGORIA"), TTipoParamSP.Input);
                 if (_query.Execute())
                 {
                     _query.Data.TableName = "Consecutivo";

@@ -47,10 +47,10 @@ namespace WELVAVEX.Planillas
                 update.SetValue("Fecha_AplicaPL", new TValue(Cols.Fecha_AplicaPL));
                 update.SetValue("NominaAplicaPL", new TValue(Cols.NominaAplicaPL));
                 update.SetValue("Usuario_AplicaPL", new TValue(Cols.Usuario_AplicaPL));
-                update.Where(new TField("ID"), OperadoresFiltros._Igual, new TValue(Cols.ID));
-                update.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-                update.Where(new TField("Sucursal"), OperadoresFiltros._Igual, new TValue(Cols.Sucursal));
-                update.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(Cols.Empleado));
+                update.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
+                update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                update.Where(new TField("Sucursal"), OperadoresFiltros.Igual, new TValue(Cols.Sucursal));
+                update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
                 if (!update.Execute())
                 {
@@ -79,13 +79,13 @@ namespace WELVAVEX.Planillas
             {
                 // Left joins keep the header row updatable even if the employee has no matching
                 // PL_Empleados or PL_TipoPlanilla row.
-                TJoin Empleados = new TJoin(TTipoJoin._Left, "PL_Empleados", "B");
-                Empleados.Where(new TField("B", "Empresa"), OperadoresFiltros._Igual, new TField("A", "Empresa"));
-                Empleados.Where(new TField("B", "Empleado"), OperadoresFiltros._Igual, new TField("A", "Empleado"));
+                TJoin Empleados = new TJoin(TTipoJoin.Left, "PL_Empleados", "B");
+                Empleados.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Empleados.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
-                TJoin TipoPL = new TJoin(TTipoJoin._Left, "PL_TipoPlanilla", "C");
-                TipoPL.Where(new TField("C", "Empresa"), OperadoresFiltros._Igual, new TField("B", "Empresa"));
-                TipoPL.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros._Igual, new TField("B", "TipoPlanilla"));
+                TJoin TipoPL = new TJoin(TTipoJoin.Left, "PL_TipoPlanilla", "C");
+                TipoPL.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                TipoPL.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("B", "TipoPlanilla"));
 
 
                 bool valida = true;
@@ -107,10 +107,10 @@ namespace WELVAVEX.Planillas
                 update.From(new TFrom("RM_Control_Entradas_Encabezado", "A", true));
                 update.From(Empleados);
                 update.From(TipoPL);
-                update.Where(new TField("A", "ID"), OperadoresFiltros._Igual, new TValue(Cols.ID));
-                update.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-                update.Where(new TField("A", "Sucursal"), OperadoresFiltros._Igual, new TValue(Cols.Sucursal));
-                update.Where(new TField("A", "Empleado"), OperadoresFiltros._Igual, new TValue(Cols.Empleado));
+                update.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
+                update.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                update.Where(new TField("A", "Sucursal"), OperadoresFiltros.Igual, new TValue(Cols.Sucursal));
+                update.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
                 if (!update.Execute())
                 {
@@ -139,10 +139,10 @@ namespace WELVAVEX.Planillas
 
                 TDelete delete = new TDelete(this._Transaccion.Conexion);
                 delete.Table = "RM_Control_Entradas_Encabezado";
-                delete.Where(new TField("ID"), OperadoresFiltros._Igual, new TValue(Cols.ID));
-                delete.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-                delete.Where(new TField("Sucursal"), OperadoresFiltros._Igual, new TValue(Cols.Sucursal));
-                delete.Where(new TField("Empleado"), OperadoresFiltros._Igual, new TValue(Cols.Empleado));
+                delete.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
+                delete.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                delete.Where(new TField("Sucursal"), OperadoresFiltros.Igual, new TValue(Cols.Sucursal));
+                delete.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
                 if (!delete.Execute())
                 {
@@ -197,10 +197,10 @@ namespace WELVAVEX.Planillas
                 query.Selected(new TValue(0, "SalHora"));
 
                 query.From(new TFrom("RM_Control_Entradas_Encabezado", "A", true));
-                query.Where(new TField("A", "ID"), OperadoresFiltros._Igual, new TValue(Cols.ID));
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(Cols.Empresa));
-                query.Where(new TField("A", "Sucursal"), OperadoresFiltros._Igual, new TValue(Cols.Sucursal));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._Igual, new TValue(Cols.Empleado));
+                query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                query.Where(new TField("A", "Sucursal"), OperadoresFiltros.Igual, new TValue(Cols.Sucursal));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
 
 
 
@@ -320,22 +320,22 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Id > 0)
                 {
-                    query.Where(new TField("A", "ID"), OperadoresFiltros._Igual, new TValue(pParam.Id));
+                    query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
 
                 if (pParam.Empresa > 0)
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Sucursal > 0)
                 {
-                    query.Where(new TField("A", "Sucursal"), OperadoresFiltros._Igual, new TValue(pParam.Sucursal));
+                    query.Where(new TField("A", "Sucursal"), OperadoresFiltros.Igual, new TValue(pParam.Sucursal));
                 }
 
                 if (pParam.Empleado > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._Igual, new TValue(pParam.Empleado));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
 
@@ -378,9 +378,9 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin Empleados = new TJoin(TTipoJoin._Left, "PL_Empleados", "B");
-                Empleados.Where(new TField("B", "Empresa"), OperadoresFiltros._Igual, new TField("A", "Empresa"));
-                Empleados.Where(new TField("B", "Empleado"), OperadoresFiltros._Igual, new TField("A", "Empleado"));
+                TJoin Empleados = new TJoin(TTipoJoin.Left, "PL_Empleados", "B");
+                Empleados.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Empleados.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 TQuery query = new TQuery(this._Transaccion.Conexion);
                 query.Selected(new TField("A", "ID"));
@@ -413,44 +413,44 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Id > 0)
                 {
-                    query.Where(new TField("A", "ID"), OperadoresFiltros._Igual, new TValue(pParam.Id));
+                    query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
 
                 if (pParam.Empresa > 0)
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Sucursal > 0)
                 {
-                    query.Where(new TField("A", "Sucursal"), OperadoresFiltros._Igual, new TValue(pParam.Sucursal));
+                    query.Where(new TField("A", "Sucursal"), OperadoresFiltros.Igual, new TValue(pParam.Sucursal));
                 }
 
                 if (pParam.Empleado > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._Igual, new TValue(pParam.Empleado));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
                 // Filters on B drop rows with no matching employee, since the null join columns
                 // never equal the value.
                 if (pParam.Area > 0)
                 {
-                    query.Where(new TField("B", "Area"), OperadoresFiltros._Igual, new TValue(pParam.Area));
+                    query.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
 
                 if (pParam.Depto > 0)
                 {
-                    query.Where(new TField("B", "Depto"), OperadoresFiltros._Igual, new TValue(pParam.Depto));
+                    query.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
 
                 if (pParam.TipoPlanilla > 0)
                 {
-                    query.Where(new TField("B", "TipoPlanilla"), OperadoresFiltros._Igual, new TValue(pParam.TipoPlanilla));
+                    query.Where(new TField("B", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
 
                 if (pParam.EstadoHoras != null && pParam.EstadoHoras != "")
                 {
-                    query.Where(new TField("A", "Estado"), OperadoresFiltros._Igual, new TValue(pParam.EstadoHoras));
+                    query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(pParam.EstadoHoras));
                 }
 
 

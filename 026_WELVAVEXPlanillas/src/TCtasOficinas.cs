@@ -350,12 +350,12 @@ namespace WELVAVEX.Planillas
 
                 // PL_Oficinas is right-joined on company only. The office is then narrowed by the
                 // Area, Depto, Seccion and id filters in the WHERE clause.
-                TJoin Join2 = new TJoin(TTipoJoin.RightJoin, "PL_Oficinas", "C");
+                TJoin Join2 = new TJoin(TTipoJoin.Right, "PL_Oficinas", "C");
                 Join2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
 
                 // A mapping row must match the office on all five key parts, and the item on Tipo
                 // and Id (stored as Ingreso).
-                TJoin Join3 = new TJoin(TTipoJoin.InnerJoin, "Pl_CtasOficinas", "B");
+                TJoin Join3 = new TJoin(TTipoJoin.Inner, "Pl_CtasOficinas", "B");
                 Join3.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join3.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
                 Join3.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
@@ -364,33 +364,33 @@ namespace WELVAVEX.Planillas
                 Join3.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
                 Join3.Where(new TField("B", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
 
-                TJoin Join4 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
+                TJoin Join4 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
                 Join4.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join4.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo"));
 
-                TJoin Join5 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
+                TJoin Join5 = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
                 Join5.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join5.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
                 // F is the item's own account from the catalogue. It is used below as the fallback
                 // when the office mapping gives no account.
-                TJoin Join6 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "F");
+                TJoin Join6 = new TJoin(TTipoJoin.Inner, "Catalogo", "F");
                 Join6.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
                 Join6.Where(new TField("F", "ID"), OperadoresFiltros.Igual, new TField("I", "CtaContable"));
 
-                TJoin Join7 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "G");
+                TJoin Join7 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "G");
                 Join7.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join7.Where(new TField("G", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo2"));
 
-                TJoin Join8 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "H");
+                TJoin Join8 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "H");
                 Join8.Where(new TField("H", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join8.Where(new TField("H", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo3"));
 
-                TJoin Join9 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "J");
+                TJoin Join9 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "J");
                 Join9.Where(new TField("J", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join9.Where(new TField("J", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo4"));
 
-                TJoin Join10 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "K");
+                TJoin Join10 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "K");
                 Join10.Where(new TField("K", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join10.Where(new TField("K", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo5"));
 
@@ -452,9 +452,9 @@ namespace WELVAVEX.Planillas
 
                 // Sorts by item. Within an item, CtaContable and Centro_Costo are descending, so
                 // stored ids come before the -1 placeholders.
-                Query.OrdenBy(new TField("", "Ingreso"), TipoOrden.ASC);
-                Query.OrdenBy(new TField("", "CtaContable"), TipoOrden.Desc);
-                Query.OrdenBy(new TField("", "Centro_Costo"), TipoOrden.Desc);
+                Query.OrdenBy(new TField("", "Ingreso"), TipoOrden.Ascendente);
+                Query.OrdenBy(new TField("", "CtaContable"), TipoOrden.Descendente);
+                Query.OrdenBy(new TField("", "Centro_Costo"), TipoOrden.Descendente);
 
                 if (Query.Open())
                 {
@@ -508,16 +508,16 @@ namespace WELVAVEX.Planillas
                 TUnion Union = new TUnion(_Transaccion.Conexion);
                 TQuery Query2 = new TQuery(_Transaccion.Conexion);
 
-                TJoin Join1 = new TJoin(TTipoJoin.RightJoin, "Pl_CtasOficinas", "C");
+                TJoin Join1 = new TJoin(TTipoJoin.Right, "Pl_CtasOficinas", "C");
                 Join1.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
                 Join1.Where(new TField("C", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
                 Join1.Where(new TField("C", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
 
-                TJoin Join2 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
+                TJoin Join2 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
                 Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join2.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
-                TJoin Join3 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
+                TJoin Join3 = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
                 Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join3.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("C", "CtaContable"));
 
@@ -552,10 +552,10 @@ namespace WELVAVEX.Planillas
                 Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 Query.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
-                TJoin Join4 = new TJoin(TTipoJoin.RightJoin, "PL_Oficinas", "C");
+                TJoin Join4 = new TJoin(TTipoJoin.Right, "PL_Oficinas", "C");
                 Join4.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
 
-                TJoin Join5 = new TJoin(TTipoJoin.InnerJoin, "Pl_CtasOficinas", "B");
+                TJoin Join5 = new TJoin(TTipoJoin.Inner, "Pl_CtasOficinas", "B");
                 Join5.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join5.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
                 Join5.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
@@ -564,11 +564,11 @@ namespace WELVAVEX.Planillas
                 Join5.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
                 Join5.Where(new TField("B", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
 
-                TJoin Join6 = new TJoin(TTipoJoin.InnerJoin, "Catalogo_Centro_Costo", "D");
+                TJoin Join6 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
                 Join2.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join2.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
-                TJoin Join7 = new TJoin(TTipoJoin.InnerJoin, "Catalogo", "E");
+                TJoin Join7 = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
                 Join3.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join3.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
@@ -604,8 +604,8 @@ namespace WELVAVEX.Planillas
                 Query2.Where(new TField("C", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 Query2.Where(new TField("I", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
 
-                Query2.OrdenBy(new TField("Ordene"), TipoOrden.ASC);
-                Query2.OrdenBy(new TField("", "Ingreso"), TipoOrden.ASC);
+                Query2.OrdenBy(new TField("Ordene"), TipoOrden.Ascendente);
+                Query2.OrdenBy(new TField("", "Ingreso"), TipoOrden.Ascendente);
 
 
                 // Both selects go into the UNION in this order, and it is opened as a single

@@ -51,12 +51,12 @@ namespace WELVAVEX.Planillas
 
                 // All six key columns are matched so that exactly one entry is touched; dropping
                 // any of them would update every office or provision sharing the rest.
-                Update.Where(new TField("Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Update.Where(new TField("Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Update.Where(new TField("Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Update.Where(new TField("Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Update.Where(new TField("Oficina"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
-                Update.Where(new TField("Provision"), OperadoresFiltros.opIgual, new TValue(Cols.Provision));
+                Update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Update.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Update.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Update.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Update.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Update.Where(new TField("Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
                 // These SetValue calls sit after the filters but still belong to the SET list; the
                 // builder keeps values and filters apart, so their position does not matter.
                 Update.SetValue("Centro_Costo2", new TValue(Cols.Centro_Costo2));
@@ -100,12 +100,12 @@ namespace WELVAVEX.Planillas
 
                 Delete.Table = "Pl_CtasProvision";
 
-                Delete.Where(new TField("Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Delete.Where(new TField("Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Delete.Where(new TField("Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Delete.Where(new TField("Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Delete.Where(new TField("Oficina"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
-                Delete.Where(new TField("Provision"), OperadoresFiltros.opIgual, new TValue(Cols.Provision));
+                Delete.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Delete.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Delete.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Delete.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Delete.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Delete.Where(new TField("Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
 
                 if (!Delete.Execute())
                 {
@@ -163,12 +163,12 @@ namespace WELVAVEX.Planillas
 
                 Query.From(new TFrom("Pl_CtasProvision", "A", true));
 
-                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Query.Where(new TField("A", "Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Query.Where(new TField("A", "Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
-                Query.Where(new TField("A", "Provision"), OperadoresFiltros.opIgual, new TValue(Cols.Provision));
+                Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
+                Query.Where(new TField("A", "Provision"), OperadoresFiltros.Igual, new TValue(Cols.Provision));
 
                 if (Query.Open())
                 {
@@ -299,22 +299,22 @@ namespace WELVAVEX.Planillas
                 Query.From(new TFrom("Pl_CtasProvision", "A", true));
 
                 if (pParam.Empresa > 0)
-                    Query.Where(new TField("A", "Empresa"), OperadoresFiltros.opIgual, new TValue(pParam.Empresa));
+                    Query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
 
                 if (pParam.Area > 0)
-                    Query.Where(new TField("A", "Area"), OperadoresFiltros.opIgual, new TValue(pParam.Area));
+                    Query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
 
                 if (pParam.Depto > 0)
-                    Query.Where(new TField("A", "Depto"), OperadoresFiltros.opIgual, new TValue(pParam.Depto));
+                    Query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
 
                 if (pParam.Seccion > 0)
-                    Query.Where(new TField("A", "Seccion"), OperadoresFiltros.opIgual, new TValue(pParam.Seccion));
+                    Query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
 
                 if (pParam.Oficina > 0)
-                    Query.Where(new TField("A", "Oficina"), OperadoresFiltros.opIgual, new TValue(pParam.Oficina));
+                    Query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
 
                 if (pParam.Provision > 0)
-                    Query.Where(new TField("A", "Provision"), OperadoresFiltros.opIgual, new TValue(pParam.Provision));
+                    Query.Where(new TField("A", "Provision"), OperadoresFiltros.Igual, new TValue(pParam.Provision));
 
                 if (Query.Open())
                 {
@@ -375,49 +375,49 @@ namespace WELVAVEX.Planillas
                 // Right join from provisions to offices so that each office of the company is
                 // paired with every provision, giving one candidate row per provision before the
                 // saved entries are matched.
-                TJoin JPlOficinas = new TJoin(TTipoJoin.tlRightJoin, "PL_Oficinas", "C");
-                JPlOficinas.Where(new TField("C", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
+                TJoin JPlOficinas = new TJoin(TTipoJoin.Right, "PL_Oficinas", "C");
+                JPlOficinas.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("P", "Empresa"));
 
                 // Saved entries are matched on the full key: company, area, department, section,
                 // the office Id and the provision Id.
-                TJoin JCtasProvision = new TJoin(TTipoJoin.LeftJoin, "Pl_CtasProvision", "B");
-                JCtasProvision.Where(new TField("B", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCtasProvision.Where(new TField("B", "Area"), OperadoresFiltros.opIgual, new TField("C", "Area"));
-                JCtasProvision.Where(new TField("B", "Depto"), OperadoresFiltros.opIgual, new TField("C", "Depto"));
-                JCtasProvision.Where(new TField("B", "Seccion"), OperadoresFiltros.opIgual, new TField("C", "Seccion"));
-                JCtasProvision.Where(new TField("B", "Oficina"), OperadoresFiltros.opIgual, new TField("C", "Id"));
-                JCtasProvision.Where(new TField("B", "Provision"), OperadoresFiltros.opIgual, new TField("P", "Id"));
+                TJoin JCtasProvision = new TJoin(TTipoJoin.Left, "Pl_CtasProvision", "B");
+                JCtasProvision.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCtasProvision.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
+                JCtasProvision.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
+                JCtasProvision.Where(new TField("B", "Seccion"), OperadoresFiltros.Igual, new TField("C", "Seccion"));
+                JCtasProvision.Where(new TField("B", "Oficina"), OperadoresFiltros.Igual, new TField("C", "Id"));
+                JCtasProvision.Where(new TField("B", "Provision"), OperadoresFiltros.Igual, new TField("P", "Id"));
 
-                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "D");
-                JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo"));
+                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "D");
+                JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo"));
 
-                TJoin JCatalogo1 = new TJoin(TTipoJoin.LeftJoin, "Catalogo", "E");
-                JCatalogo1.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
-                JCatalogo1.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("B", "CtaContable"));
+                TJoin JCatalogo1 = new TJoin(TTipoJoin.Left, "Catalogo", "E");
+                JCatalogo1.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                JCatalogo1.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
-                TJoin JCatalogo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo", "F");
+                TJoin JCatalogo2 = new TJoin(TTipoJoin.Inner, "Catalogo", "F");
                 // Second copy of the account catalogue, keyed on the provision's own expense
                 // account, used as the fallback account code and name when no ledger account has
                 // been saved for the office.
-                JCatalogo2.Where(new TField("F", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
-                JCatalogo2.Where(new TField("F", "ID"), OperadoresFiltros.opIgual, new TField("P", "Cuenta_Gasto"));
+                JCatalogo2.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("P", "Empresa"));
+                JCatalogo2.Where(new TField("F", "ID"), OperadoresFiltros.Igual, new TField("P", "Cuenta_Gasto"));
 
-                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "G");
-                JCatalogo_Centro_Costo2.Where(new TField("G", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
-                JCatalogo_Centro_Costo2.Where(new TField("G", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo2"));
+                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "G");
+                JCatalogo_Centro_Costo2.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                JCatalogo_Centro_Costo2.Where(new TField("G", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo2"));
 
-                TJoin JCatalogo_Centro_Costo3 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "H");
-                JCatalogo_Centro_Costo3.Where(new TField("H", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
-                JCatalogo_Centro_Costo3.Where(new TField("H", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo3"));
+                TJoin JCatalogo_Centro_Costo3 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "H");
+                JCatalogo_Centro_Costo3.Where(new TField("H", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                JCatalogo_Centro_Costo3.Where(new TField("H", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo3"));
 
-                TJoin JCatalogo_Centro_Costo4 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "J");
-                JCatalogo_Centro_Costo4.Where(new TField("J", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
-                JCatalogo_Centro_Costo4.Where(new TField("J", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo4"));
+                TJoin JCatalogo_Centro_Costo4 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "J");
+                JCatalogo_Centro_Costo4.Where(new TField("J", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                JCatalogo_Centro_Costo4.Where(new TField("J", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo4"));
 
-                TJoin JCatalogo_Centro_Costo5 = new TJoin(TTipoJoin.LeftJoin, "Catalogo_Centro_Costo", "K");
-                JCatalogo_Centro_Costo5.Where(new TField("K", "Empresa"), OperadoresFiltros.opIgual, new TField("B", "Empresa"));
-                JCatalogo_Centro_Costo5.Where(new TField("K", "ID"), OperadoresFiltros.opIgual, new TField("B", "Centro_Costo5"));
+                TJoin JCatalogo_Centro_Costo5 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "K");
+                JCatalogo_Centro_Costo5.Where(new TField("K", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                JCatalogo_Centro_Costo5.Where(new TField("K", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo5"));
 
                 Query.Selected(new TField("C", "Empresa"));
                 Query.Selected(new TField("C", "Area"));
@@ -471,16 +471,16 @@ namespace WELVAVEX.Planillas
 
                 // The company filter is applied on the provision table and the remaining filters
                 // on the office, so the office in Cols selects which office's entries are shown.
-                Query.Where(new TField("P", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Query.Where(new TField("C", "Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Query.Where(new TField("C", "Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Query.Where(new TField("C", "Id"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
+                Query.Where(new TField("P", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("C", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("C", "Id"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
                 // Rows come back by provision, then by expense account and cost centre descending.
-                Query.OrdenBy(new TField("", "Provision"), TipoOrden.otAscendente);
-                Query.OrdenBy(new TField("P", "Cuenta_Gasto"), TipoOrden.otDescendente);
-                Query.OrdenBy(new TField("", "Centro_Costo"), TipoOrden.otDescendente);
+                Query.OrdenBy(new TField("", "Provision"), TipoOrden.Ascendente);
+                Query.OrdenBy(new TField("P", "Cuenta_Gasto"), TipoOrden.Descendente);
+                Query.OrdenBy(new TField("", "Centro_Costo"), TipoOrden.Descendente);
 
                 // An empty result returns false with a message but is not logged as an error,
                 // unlike a failed query.
@@ -533,17 +533,17 @@ namespace WELVAVEX.Planillas
                 TUnion Union = new TUnion(_Transaccion.Conexion);
                 TQuery Query2 = new TQuery(_Transaccion.Conexion);
 
-                TJoin JCtasProvision = new TJoin(TTipoJoin.tlRightJoin, "Pl_CtasProvision", "C");
-                JCtasProvision.Where(new TField("C", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
-                JCtasProvision.Where(new TField("C", "Provision"), OperadoresFiltros.opIgual, new TField("P", "Id"));
+                TJoin JCtasProvision = new TJoin(TTipoJoin.Right, "Pl_CtasProvision", "C");
+                JCtasProvision.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("P", "Empresa"));
+                JCtasProvision.Where(new TField("C", "Provision"), OperadoresFiltros.Igual, new TField("P", "Id"));
 
-                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "D");
-                JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("C", "Centro_Costo"));
+                TJoin JCatalogo_Centro_Costo = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
+                JCatalogo_Centro_Costo.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCatalogo_Centro_Costo.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
-                TJoin JCatalogo = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo", "E");
-                JCatalogo.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCatalogo.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("C", "CtaContable"));
+                TJoin JCatalogo = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
+                JCatalogo.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCatalogo.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("C", "CtaContable"));
 
                 Query.Selected(new TValue(1, "Ordene"));
                 Query.Selected(new TField("C", "Empresa"));
@@ -567,30 +567,30 @@ namespace WELVAVEX.Planillas
                 Query.From(JCatalogo_Centro_Costo);
                 Query.From(JCatalogo);
 
-                Query.Where(new TField("C", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Query.Where(new TField("C", "Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Query.Where(new TField("C", "Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Query.Where(new TField("C", "Oficina"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
+                Query.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query.Where(new TField("C", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query.Where(new TField("C", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query.Where(new TField("C", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
-                TJoin JPlOficinas = new TJoin(TTipoJoin.tlRightJoin, "PL_Oficinas", "C");
-                JPlOficinas.Where(new TField("C", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
+                TJoin JPlOficinas = new TJoin(TTipoJoin.Right, "PL_Oficinas", "C");
+                JPlOficinas.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("P", "Empresa"));
 
-                TJoin JCtasProvision2 = new TJoin(TTipoJoin.tlInnerJoin, "Pl_CtasProvision", "B");
-                JCtasProvision2.Where(new TField("B", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCtasProvision2.Where(new TField("B", "Area"), OperadoresFiltros.opIgual, new TField("C", "Area"));
-                JCtasProvision2.Where(new TField("B", "Depto"), OperadoresFiltros.opIgual, new TField("C", "Depto"));
-                JCtasProvision2.Where(new TField("B", "Seccion"), OperadoresFiltros.opIgual, new TField("C", "Seccion"));
-                JCtasProvision2.Where(new TField("B", "Oficina"), OperadoresFiltros.opIgual, new TField("C", "Id"));
-                JCtasProvision2.Where(new TField("B", "Provision"), OperadoresFiltros.opIgual, new TField("P", "Id"));
+                TJoin JCtasProvision2 = new TJoin(TTipoJoin.Inner, "Pl_CtasProvision", "B");
+                JCtasProvision2.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCtasProvision2.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
+                JCtasProvision2.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
+                JCtasProvision2.Where(new TField("B", "Seccion"), OperadoresFiltros.Igual, new TField("C", "Seccion"));
+                JCtasProvision2.Where(new TField("B", "Oficina"), OperadoresFiltros.Igual, new TField("C", "Id"));
+                JCtasProvision2.Where(new TField("B", "Provision"), OperadoresFiltros.Igual, new TField("P", "Id"));
 
-                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo_Centro_Costo", "D");
-                JCatalogo_Centro_Costo2.Where(new TField("D", "Empresa"), OperadoresFiltros.opIgual, new TField("C", "Empresa"));
-                JCatalogo_Centro_Costo2.Where(new TField("D", "ID"), OperadoresFiltros.opIgual, new TField("C", "Centro_Costo"));
+                TJoin JCatalogo_Centro_Costo2 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
+                JCatalogo_Centro_Costo2.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                JCatalogo_Centro_Costo2.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("C", "Centro_Costo"));
 
-                TJoin JCatalogo2 = new TJoin(TTipoJoin.tlInnerJoin, "Catalogo", "E");
-                JCatalogo2.Where(new TField("E", "Empresa"), OperadoresFiltros.opIgual, new TField("P", "Empresa"));
-                JCatalogo2.Where(new TField("E", "ID"), OperadoresFiltros.opIgual, new TField("P", "CtaContable"));
+                TJoin JCatalogo2 = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
+                JCatalogo2.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("P", "Empresa"));
+                JCatalogo2.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("P", "CtaContable"));
 
                 Query2.Selected(new TValue(1, "Ordene"));
                 Query2.Selected(new TField("C", "Empresa"));
@@ -616,14 +616,14 @@ namespace WELVAVEX.Planillas
                 Query2.From(JCatalogo_Centro_Costo2);
                 Query2.From(JCatalogo2);
 
-                Query2.Where(new TField("P", "Empresa"), OperadoresFiltros.opIgual, new TValue(Cols.Empresa));
-                Query2.Where(new TField("C", "Area"), OperadoresFiltros.opIgual, new TValue(Cols.Area));
-                Query2.Where(new TField("C", "Depto"), OperadoresFiltros.opIgual, new TValue(Cols.Depto));
-                Query2.Where(new TField("C", "Seccion"), OperadoresFiltros.opIgual, new TValue(Cols.Seccion));
-                Query2.Where(new TField("C", "Oficina"), OperadoresFiltros.opIgual, new TValue(Cols.Oficina));
+                Query2.Where(new TField("P", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Query2.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                Query2.Where(new TField("C", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                Query2.Where(new TField("C", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                Query2.Where(new TField("C", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
-                Query2.OrdenBy(new TField("Ordene"), TipoOrden.otAscendente);
-                Query2.OrdenBy(new TField("", "Provision"), TipoOrden.otAscendente);
+                Query2.OrdenBy(new TField("Ordene"), TipoOrden.Ascendente);
+                Query2.OrdenBy(new TField("", "Provision"), TipoOrden.Ascendente);
 
                 Union.AddSql(Query);
                 Union.AddSql(Query2);
@@ -764,7 +764,7 @@ namespace WELVAVEX.Planillas
 
                 SP.ResultData = true;
                 SP.SpName = "PL_Consecutivo";
-                SP.Param(new TValue(Cols.Empresa), TTipoParamSP.tpIn);
+                SP.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
                 
                 if (SP.Execute())
                 {

@@ -36,12 +36,12 @@ namespace WELVAVEX.Planillas
                 // Left joins keep a PL_DatosINS row even when its employee or work-day type has no
                 // match. The joined columns then come back as database nulls, which Record_Col has
                 // to read.
-                TJoin join = new TJoin(TTipoJoin.LeftJoin, "Pl_Empleados", "E");
-                join.Where(new TField("E","Empresa"),OperadoresFiltros.IsEqual, new TField("A","Empresa"));
-                join.Where(new TField("E", "Empleado"), OperadoresFiltros.IsEqual, new TField("A", "Empleado"));
+                TJoin join = new TJoin(TTipoJoin.Left, "Pl_Empleados", "E");
+                join.Where(new TField("E","Empresa"),OperadoresFiltros.Igual, new TField("A","Empresa"));
+                join.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
-                TJoin join2 = new TJoin(TTipoJoin.LeftJoin, "PL_TipoJornada", "TJ");
-                join2.Where(new TField("TJ", "id"), OperadoresFiltros.IsEqual, new TField("E", "TipoJornada"));
+                TJoin join2 = new TJoin(TTipoJoin.Left, "PL_TipoJornada", "TJ");
+                join2.Where(new TField("TJ", "id"), OperadoresFiltros.Igual, new TField("E", "TipoJornada"));
 
                 // Builds "Apellido1 Apellido2 Nombre" from trimmed parts, separated by single
                 // spaces. For example "Mora", "Solis", "Ana" becomes "Mora Solis Ana".
@@ -99,30 +99,30 @@ namespace WELVAVEX.Planillas
 
                 if (Cols.Empresa > 0)
                 {
-                    Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.IsEqual, new TValue(pParam.Empresa));
+                    Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (Cols.Empleado > 0)
                 {
-                    Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.IsEqual, new TValue(pParam.Empleado));
+                    Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (Cols.Poliza > 0)
                 {
-                    Consulta.Where(new TField("A", "Poliza"), OperadoresFiltros.IsEqual, new TValue(pParam.Poliza));
+                    Consulta.Where(new TField("A", "Poliza"), OperadoresFiltros.Igual, new TValue(pParam.Poliza));
                 }
 
                 if (Cols.Mes > 0)
                 {
-                    Consulta.Where(new TField("A", "Mes"), OperadoresFiltros.IsEqual, new TValue(pParam.Mes));
+                    Consulta.Where(new TField("A", "Mes"), OperadoresFiltros.Igual, new TValue(pParam.Mes));
                 }
                 if (Cols.Ano > 0)
                 {
                     // Cols.Ano gates this filter while the value comes from pParam.Anno, which is
                     // spelled differently.
-                    Consulta.Where(new TField("A", "Ano"), OperadoresFiltros.IsEqual, new TValue(pParam.Anno));
+                    Consulta.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(pParam.Anno));
                 }
                 // Rows are ordered by the joined employee number. A row with no matching employee
                 // has a null key there and sorts with the other nulls.
-                Consulta.OrdenBy("E", "Empleado", TipoOrden.Ascending);
+                Consulta.OrdenBy("E", "Empleado", TipoOrden.Ascendente);
                 if (Consulta.Open())
                 {
                     // An empty result counts as failure. MsgError explains it and the stored data

@@ -40,12 +40,12 @@ namespace WELVAVEX.Planillas
                 Upd.SetValue("Monto", new TValue(Cols.Monto));
                 Upd.SetValue("Saldo", new TValue(Cols.Saldo));
                 Upd.SetValue("prioridad", new TValue(Cols.prioridad));
-                Upd.Where(new TField("Empresa"), OperadoresFiltros.IsEqual, new TValue(Cols.Empresa));
-                Upd.Where(new TField("Empleado"), OperadoresFiltros.IsEqual, new TValue(Cols.Empleado));
-                Upd.Where(new TField("IngresoDeduccion"), OperadoresFiltros.IsEqual, new TValue(Cols.IngresoDeduccion));
-                Upd.Where(new TField("Tipo"), OperadoresFiltros.IsEqual, new TValue(Cols.Tipo));
-                Upd.Where(new TField("TipoPlanilla"), OperadoresFiltros.IsEqual, new TValue(Cols.TipoPlanilla));
-                Upd.Where(new TField("NumNomina"), OperadoresFiltros.IsEqual, new TValue(Cols.NumNomina));
+                Upd.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Upd.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Upd.Where(new TField("IngresoDeduccion"), OperadoresFiltros.Igual, new TValue(Cols.IngresoDeduccion));
+                Upd.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
+                Upd.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                Upd.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
                 if (!Upd.Execute())
                 {
                     WELVAVEX.Mensajes.Metodos.Save_Msg(this, Upd.MSG_Error, "Modificar");
@@ -75,12 +75,12 @@ namespace WELVAVEX.Planillas
                 bool Result = true;
                 TDelete Del = new TDelete(_Transaccion.Conexion);
                 Del.Table = "PL_DeducNoAplicadas";
-                Del.Where(new TField("Empresa"), OperadoresFiltros.IsEqual, new TValue(Cols.Empresa));
-                Del.Where(new TField("Empleado"), OperadoresFiltros.IsEqual, new TValue(Cols.Empleado));
-                Del.Where(new TField("IngresoDeduccion"), OperadoresFiltros.IsEqual, new TValue(Cols.IngresoDeduccion));
-                Del.Where(new TField("Tipo"), OperadoresFiltros.IsEqual, new TValue(Cols.Tipo));
-                Del.Where(new TField("TipoPlanilla"), OperadoresFiltros.IsEqual, new TValue(Cols.TipoPlanilla));
-                Del.Where(new TField("NumNomina"), OperadoresFiltros.IsEqual, new TValue(Cols.NumNomina));
+                Del.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Del.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Del.Where(new TField("IngresoDeduccion"), OperadoresFiltros.Igual, new TValue(Cols.IngresoDeduccion));
+                Del.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
+                Del.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                Del.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
                 if (!Del.Execute())
                 {
                     WELVAVEX.Mensajes.Metodos.Save_Msg(this, Del.MSG_Error, "Eliminar");
@@ -121,12 +121,12 @@ namespace WELVAVEX.Planillas
                 Consulta.Selected(new TValue(0.0m, "Abono"));
                 Consulta.Selected(new TValue("", "NomIngDed"));
                 Consulta.From(new TFrom("PL_DeducNoAplicadas", "A", true));
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.IsEqual, new TValue(Cols.Empresa));
-                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.IsEqual, new TValue(Cols.Empleado));
-                Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.IsEqual, new TValue(Cols.IngresoDeduccion));
-                Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.IsEqual, new TValue(Cols.Tipo));
-                Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.IsEqual, new TValue(Cols.TipoPlanilla));
-                Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.IsEqual, new TValue(Cols.NumNomina));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Igual, new TValue(Cols.IngresoDeduccion));
+                Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
+                Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
 
 
 
@@ -270,27 +270,27 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.IsEqual, new TValue(pParam.Empresa));
+                    Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.IsEqual, new TValue(pParam.Empleado));
+                    Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.Id > 0)
                 {
-                    Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.IsEqual, new TValue(pParam.Id));
+                    Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 if (pParam.Tipo != null && pParam.Tipo != "")
                 {
-                    Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.IsEqual, new TValue(pParam.Tipo));
+                    Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.Tipo));
                 }
                 if (pParam.TipoPlanilla > 0)
                 {
-                    Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.IsEqual, new TValue(pParam.TipoPlanilla));
+                    Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
                 if( pParam.NumNomina > 0)
                 {
-                    Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.IsEqual, new TValue(pParam.NumNomina));
+                    Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(pParam.NumNomina));
                 }
 
 
@@ -336,16 +336,16 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin join = new TJoin(TTipoJoin.LeftJoin, "PL_Empleados", "B");
-                join.Where(new TField("B", "Empresa"), OperadoresFiltros.IsEqual, new TField("A", "Empresa"));
-                join.Where(new TField("B", "Empleado"), OperadoresFiltros.IsEqual, new TField("A", "Empleado"));
+                TJoin join = new TJoin(TTipoJoin.Left, "PL_Empleados", "B");
+                join.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                join.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 // The item is matched on company, id and type together, because the same Id can
                 // exist under different Tipo values.
-                TJoin join2 = new TJoin(TTipoJoin.LeftJoin, "PL_Ingresos_Deducciones", "C");
-                join2.Where(new TField("C", "Empresa"), OperadoresFiltros.IsEqual, new TField("A", "Empresa"));
-                join2.Where(new TField("C", "Id"), OperadoresFiltros.IsEqual, new TField("A", "IngresoDeduccion"));
-                join2.Where(new TField("C", "Tipo"), OperadoresFiltros.IsEqual, new TField("A", "Tipo"));
+                TJoin join2 = new TJoin(TTipoJoin.Left, "PL_Ingresos_Deducciones", "C");
+                join2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                join2.Where(new TField("C", "Id"), OperadoresFiltros.Igual, new TField("A", "IngresoDeduccion"));
+                join2.Where(new TField("C", "Tipo"), OperadoresFiltros.Igual, new TField("A", "Tipo"));
 
 
                 TQuery Consulta = new TQuery(_Transaccion.Conexion);
@@ -364,17 +364,17 @@ namespace WELVAVEX.Planillas
                 Consulta.From(new TFrom("PL_DeducNoAplicadas", "A", true));
                 Consulta.From(join);
                 Consulta.From(join2);
-                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.IsEqual, new TValue(Cols.Empresa));
+                Consulta.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
                 // IsBlank filters on these key columns restrict which rows are returned. Their
                 // exact meaning depends on how IsBlank is rendered.
-                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.IsBlank, null);
-                Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.IsBlank, null);
-                Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.IsBlank, null);
-                Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.IsBlank, null);
-                Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.IsBlank, null);
+                Consulta.Where(new TField("A", "Empleado"), OperadoresFiltros.Es_Nulo, null);
+                Consulta.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Es_Nulo, null);
+                Consulta.Where(new TField("A", "Tipo"), OperadoresFiltros.Es_Nulo, null);
+                Consulta.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Es_Nulo, null);
+                Consulta.Where(new TField("A", "NumNomina"), OperadoresFiltros.Es_Nulo, null);
                 // Rows whose Saldo is zero or negative are left out, so rows that are fully
                 // applied do not show up.
-                Consulta.Where(new TField("A", "Saldo"), OperadoresFiltros.Greater, new TValue(0));
+                Consulta.Where(new TField("A", "Saldo"), OperadoresFiltros.Mayor, new TValue(0));
 
 
 

@@ -38,9 +38,9 @@ namespace WELVAVEX.Planillas
                 smt.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
                 // Empresa, Area and Id together identify one department.
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                smt.Where(new TField("Id"), OperadoresFiltros._igual_, new TValue(Cols.Id));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                smt.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(Cols.Id));
 
                 if (!smt.Execute())
                 {
@@ -71,9 +71,9 @@ namespace WELVAVEX.Planillas
                 TDelete smt = new TDelete(_Transaccion.Conexion);
 
                 smt.Table = "PL_Departamentos";
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                smt.Where(new TField("Id"), OperadoresFiltros._igual_, new TValue(Cols.Id));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                smt.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(Cols.Id));
 
                 if (!smt.Execute())
                 {
@@ -112,9 +112,9 @@ namespace WELVAVEX.Planillas
                 smt.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
 
                 smt.From(new TFrom("PL_Departamentos", "A", true));
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(this.Cols.Empresa));
-                smt.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(this.Cols.Area));
-                smt.Where(new TField("A", "Id"), OperadoresFiltros._igual_, new TValue(this.Cols.Id));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                smt.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(this.Cols.Area));
+                smt.Where(new TField("A", "Id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id));
 
                 if (smt.Open())
                 {
@@ -219,17 +219,17 @@ namespace WELVAVEX.Planillas
                 smt.From(new TFrom("PL_Departamentos", "A", true));
 
                 if (pParam.Empresa > 0)
-                    smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
 
                 if (pParam.Area > 0)
-                    smt.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    smt.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
 
                 if (pParam.Id > 0)
-                    smt.Where(new TField("A", "Id"), OperadoresFiltros._igual_, new TValue(pParam.Id));
+                    smt.Where(new TField("A", "Id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
 
                 // The description filter is an exact match, not a partial one.
                 if (pParam.Descripcion != null && pParam.Descripcion != "")
-                    smt.Where(new TField("A", "Descripcion"), OperadoresFiltros._igual_, new TValue(pParam.Descripcion));
+                    smt.Where(new TField("A", "Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
 
                 smt.OrdenBy("A", "Descripcion");
 
@@ -336,8 +336,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure smt = new TStoreProcedure(this._Transaccion.Conexion);
                 smt.ResultData = true;
                 smt.SpName = "PL_ConsecutivoWeb";
-                smt.Param(new TValue(Cols.Empresa), TTipoParamSP._Entrada_);
-                smt.Param(new TValue("Deptos"), TTipoParamSP._Entrada_);
+                smt.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
+                smt.Param(new TValue("Deptos"), TTipoParamSP.Input);
 
                 if (smt.Execute())
                 {

@@ -46,7 +46,7 @@ namespace WELVAVEX.Planillas
                 // This inner join on empresa, empleado and Numero drops the raise if it has no
                 // matching RH_AccionPersonal row. In that case the caller sees "No hay datos que
                 // mostrar".
-                TJoin j1 = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                TJoin j1 = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                 j1.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("A", "empresa"));
                 j1.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("A", "empleado"));
                 j1.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("A", "Numero"));
@@ -132,17 +132,17 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jCP = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                TJoin jCP = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                 jCP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("CP", "empresa"));
                 jCP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("CP", "empleado"));
                 jCP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("CP", "Numero"));
 
                 // Alias PA is joined on PuestoAnterior and alias PN on PuestoActual. The column
                 // aliases chosen in the select below decide which text lands in each field.
-                TJoin jPA = new TJoin(TTipoJoin.Inner_Join, "pl_puestos", "PA");
+                TJoin jPA = new TJoin(TTipoJoin.Inner, "pl_puestos", "PA");
                 jPA.Where(new TField("PA", "id"), OperadoresFiltros.Igual, new TField("CP", "PuestoAnterior"));
 
-                TJoin jPN = new TJoin(TTipoJoin.Inner_Join, "pl_puestos", "PN");
+                TJoin jPN = new TJoin(TTipoJoin.Inner, "pl_puestos", "PN");
                 jPN.Where(new TField("PN", "id"), OperadoresFiltros.Igual, new TField("CP", "PuestoActual"));
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
@@ -209,27 +209,27 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jT = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                TJoin jT = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                 jT.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("T", "empresa"));
                 jT.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("T", "empleado"));
                 jT.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("T", "Numero"));
 
-                TJoin jAO = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AO");
+                TJoin jAO = new TJoin(TTipoJoin.Inner, "pl_areas", "AO");
                 jAO.Where(new TField("AO", "id"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
 
                 // Department ids are only unique within an area, so the join matches on Area as
                 // well as id. Sections and offices below extend the same composite key one level
                 // at a time.
-                TJoin jDO = new TJoin(TTipoJoin.Inner_Join, "PL_Departamentos", "DO");
+                TJoin jDO = new TJoin(TTipoJoin.Inner, "PL_Departamentos", "DO");
                 jDO.Where(new TField("DO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
                 jDO.Where(new TField("DO", "id"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
 
-                TJoin jSO = new TJoin(TTipoJoin.Inner_Join, "PL_Secciones", "SO");
+                TJoin jSO = new TJoin(TTipoJoin.Inner, "PL_Secciones", "SO");
                 jSO.Where(new TField("SO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
                 jSO.Where(new TField("SO", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
                 jSO.Where(new TField("SO", "id"), OperadoresFiltros.Igual, new TField("T", "SeccionOrigen"));
 
-                TJoin jOO = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "OO");
+                TJoin jOO = new TJoin(TTipoJoin.Inner, "pl_oficinas", "OO");
                 jOO.Where(new TField("OO", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaOrigen"));
                 jOO.Where(new TField("OO", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoOrigen"));
                 jOO.Where(new TField("OO", "Seccion"), OperadoresFiltros.Igual, new TField("T", "SeccionOrigen"));
@@ -238,19 +238,19 @@ namespace WELVAVEX.Planillas
 
                 // The destination joins mirror the origin joins with a second set of aliases. One
                 // table can then appear twice without a name clash.
-                TJoin jAD = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AD");
+                TJoin jAD = new TJoin(TTipoJoin.Inner, "pl_areas", "AD");
                 jAD.Where(new TField("AD", "id"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
 
-                TJoin jDD = new TJoin(TTipoJoin.Inner_Join, "PL_Departamentos", "DD");
+                TJoin jDD = new TJoin(TTipoJoin.Inner, "PL_Departamentos", "DD");
                 jDD.Where(new TField("DD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
                 jDD.Where(new TField("DD", "id"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
 
-                TJoin jSD = new TJoin(TTipoJoin.Inner_Join, "PL_Secciones", "SD");
+                TJoin jSD = new TJoin(TTipoJoin.Inner, "PL_Secciones", "SD");
                 jSD.Where(new TField("SD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
                 jSD.Where(new TField("SD", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
                 jSD.Where(new TField("SD", "id"), OperadoresFiltros.Igual, new TField("T", "SeccionDestino"));
 
-                TJoin jOD = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "OD");
+                TJoin jOD = new TJoin(TTipoJoin.Inner, "pl_oficinas", "OD");
                 jOD.Where(new TField("OD", "Area"), OperadoresFiltros.Igual, new TField("T", "AreaDestino"));
                 jOD.Where(new TField("OD", "Depto"), OperadoresFiltros.Igual, new TField("T", "DeptoDestino"));
                 jOD.Where(new TField("OD", "Seccion"), OperadoresFiltros.Igual, new TField("T", "SeccionDestino"));
@@ -344,7 +344,7 @@ namespace WELVAVEX.Planillas
             {
                 if (Version == "V")
                 {
-                    TJoin jV = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    TJoin jV = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                     jV.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("V", "empresa"));
                     jV.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("V", "empleado"));
                     jV.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("V", "Numero"));
@@ -489,17 +489,17 @@ namespace WELVAVEX.Planillas
                 if (Version == "V")
                 {
 
-                    TJoin jPC = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    TJoin jPC = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                     jPC.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("CA", "empresa"));
                     jPC.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("CA", "empleado"));
                     jPC.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("CA", "Numero"));
 
                     // Both category names come from pl_categoria by Id through two aliases. A
                     // missing category on either side returns no row.
-                    TJoin jPL = new TJoin(TTipoJoin.Inner_Join, "pl_categoria", "CO");
+                    TJoin jPL = new TJoin(TTipoJoin.Inner, "pl_categoria", "CO");
                     jPL.Where(new TField("CO", "Id"), OperadoresFiltros.Igual, new TField("CA", "CategoriaOrigen"));
 
-                    TJoin jN = new TJoin(TTipoJoin.Inner_Join, "pl_categoria", "CD");
+                    TJoin jN = new TJoin(TTipoJoin.Inner, "pl_categoria", "CD");
                     jN.Where(new TField("CD", "Id"), OperadoresFiltros.Igual, new TField("CA", "CategoriaDestino"));
 
                     TQuery q = new TQuery(_Transaccion.Conexion);
@@ -564,7 +564,7 @@ namespace WELVAVEX.Planillas
             {
                 if (Version == "V")
                 {
-                    TJoin jP = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    TJoin jP = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                     jP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("P", "empresa"));
                     jP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("P", "empleado"));
                     jP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("P", "Numero"));
@@ -682,7 +682,7 @@ namespace WELVAVEX.Planillas
         /// </summary>
         public bool getDetallePermisoPorAnioyMes(int empresa_id, char Estado, string Tipo, int Mes, int Anio)
         {            
-            TJoin jAP = new TJoin(TTipoJoin.Left_Join, "RH_AccionPersonal", "AC");
+            TJoin jAP = new TJoin(TTipoJoin.Left, "RH_AccionPersonal", "AC");
             jAP.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("P", "empresa"));
             jAP.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("P", "empleado"));
             jAP.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("P", "Numero"));
@@ -705,12 +705,12 @@ namespace WELVAVEX.Planillas
             // Mes must be at least the start month and at most the end month. For example, Desde
             // 15/03 and Hasta 10/05 match Mes 4. The month and year tests are independent, so a
             // range from 01/12 to 15/01 matches no month.
-            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("","datepart(month,P.Desde)"));
-            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("","datepart(month,P.Hasta)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.MayorOIgual, new TField("","datepart(month,P.Desde)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.MenorOIgual, new TField("","datepart(month,P.Hasta)"));
             // The year test works the same way. A leave with both dates in 2024 matches only Anio
             // 2024.
-            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("","datepart(year,P.Desde)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("","datepart(year,P.Hasta)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.MayorOIgual, new TField("","datepart(year,P.Desde)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.MenorOIgual, new TField("","datepart(year,P.Hasta)"));
 
             if (q.Open())
             {
@@ -763,12 +763,12 @@ namespace WELVAVEX.Planillas
             {
                 if (Version == "V")
                 {
-                    TJoin jI = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    TJoin jI = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                     jI.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                     jI.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
                     jI.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("I", "Numero"));
 
-                    TJoin jTI = new TJoin(TTipoJoin.Inner_Join, "RH_TipoIncapacidad", "TI");
+                    TJoin jTI = new TJoin(TTipoJoin.Inner, "RH_TipoIncapacidad", "TI");
                     jTI.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
 
 
@@ -820,7 +820,7 @@ namespace WELVAVEX.Planillas
                 else if (Version == "N")
                 {
                     // In the "N" layout the type id comes from the header's Tipo column.
-                    TJoin jI = new TJoin(TTipoJoin.Inner_Join,"RH_TipoIncapacidad","TI");
+                    TJoin jI = new TJoin(TTipoJoin.Inner,"RH_TipoIncapacidad","TI");
                     jI.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("E", "Tipo"));                   
                     
 
@@ -887,7 +887,7 @@ namespace WELVAVEX.Planillas
             // A left join keeps the sick-leave row even without a detail. Estado <> 'N' is part of
             // the join condition, so a detail in state 'N' counts as no match rather than dropping
             // the row.
-            TJoin jD = new TJoin(TTipoJoin.Left_Join, "RH_AccionPeriodicoDetalle", "A");
+            TJoin jD = new TJoin(TTipoJoin.Left, "RH_AccionPeriodicoDetalle", "A");
             jD.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
             jD.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
             jD.Where(new TField("A", "idDetalle"), OperadoresFiltros.Igual, new TField("I", "idDetalleAP"));
@@ -911,10 +911,10 @@ namespace WELVAVEX.Planillas
             q.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));            
             // The dates tested are the detail's (A), not the sick leave's. When no detail matched,
             // A's dates are NULL, the comparisons are not true, and the row is excluded.
-            q.Where(new TValue(Mes), OperadoresFiltros.mayori_igual, new TField("", "datepart(month,A.Desde)"));
-            q.Where(new TValue(Mes), OperadoresFiltros.menori_igual, new TField("", "datepart(month,A.Hasta)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.mayori_igual, new TField("", "datepart(year,A.Desde)"));
-            q.Where(new TValue(Anio), OperadoresFiltros.menori_igual, new TField("", "datepart(year,A.Hasta)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.MayorOIgual, new TField("", "datepart(month,A.Desde)"));
+            q.Where(new TValue(Mes), OperadoresFiltros.MenorOIgual, new TField("", "datepart(month,A.Hasta)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.MayorOIgual, new TField("", "datepart(year,A.Desde)"));
+            q.Where(new TValue(Anio), OperadoresFiltros.MenorOIgual, new TField("", "datepart(year,A.Hasta)"));
 
             if (q.Open())
             {
@@ -1021,7 +1021,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jTA = new TJoin(TTipoJoin.Inner_Join, "RH_TipoAccionInformativa", "TI");
+                TJoin jTA = new TJoin(TTipoJoin.Inner, "RH_TipoAccionInformativa", "TI");
                 jTA.Where(new TField("TI", "Id"), OperadoresFiltros.Igual, new TField("AP", "TipoAccionInformativa"));                
 
                 TQuery q = new TQuery(_Transaccion.Conexion);
@@ -1082,7 +1082,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jR = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AP");
+                TJoin jR = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AP");
                 jR.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("RE", "empresa"));
                 jR.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("RE", "empleado"));
                 jR.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TField("RE", "Numero"));
@@ -1157,23 +1157,23 @@ namespace WELVAVEX.Planillas
                 // This is a left join to the employee. The area, department, section and office
                 // joins after it are inner joins on EM columns, so if the employee is missing or
                 // has no location, the row is dropped anyway.
-                TJoin jE = new TJoin(TTipoJoin.Left_Join, "pl_empleados", "EM");
+                TJoin jE = new TJoin(TTipoJoin.Left, "pl_empleados", "EM");
                 jE.Where(new TField("EM", "empresa"), OperadoresFiltros.Igual, new TField("AP", "empresa"));
                 jE.Where(new TField("EM", "empleado"), OperadoresFiltros.Igual, new TField("AP", "empleado"));                
 
-                TJoin jAR = new TJoin(TTipoJoin.Inner_Join, "pl_areas", "AR");
+                TJoin jAR = new TJoin(TTipoJoin.Inner, "pl_areas", "AR");
                 jAR.Where(new TField("AR", "Id"), OperadoresFiltros.Igual, new TField("EM", "area")); 
 
-                TJoin jD = new TJoin(TTipoJoin.Inner_Join, "pl_departamentos", "DE");
+                TJoin jD = new TJoin(TTipoJoin.Inner, "pl_departamentos", "DE");
                 jD.Where(new TField("DE", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
                 jD.Where(new TField("DE", "Id"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
 
-                TJoin jS = new TJoin(TTipoJoin.Inner_Join, "pl_secciones", "SE");
+                TJoin jS = new TJoin(TTipoJoin.Inner, "pl_secciones", "SE");
                 jS.Where(new TField("SE", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
                 jS.Where(new TField("SE", "Depto"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
                 jS.Where(new TField("SE", "Id"), OperadoresFiltros.Igual, new TField("EM", "Seccion"));
 
-                TJoin jO = new TJoin(TTipoJoin.Inner_Join, "pl_oficinas", "O");
+                TJoin jO = new TJoin(TTipoJoin.Inner, "pl_oficinas", "O");
                 jO.Where(new TField("O", "Area"), OperadoresFiltros.Igual, new TField("EM", "Area"));
                 jO.Where(new TField("O", "Depto"), OperadoresFiltros.Igual, new TField("EM", "Depto"));
                 jO.Where(new TField("O", "Seccion"), OperadoresFiltros.Igual, new TField("EM", "Seccion"));
@@ -1247,7 +1247,7 @@ namespace WELVAVEX.Planillas
             {
                 if (Version == "V")
                 {
-                    TJoin jSU = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AC");
+                    TJoin jSU = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AC");
                     jSU.Where(new TField("AC", "empresa"), OperadoresFiltros.Igual, new TField("S", "empresa"));
                     jSU.Where(new TField("AC", "empleado"), OperadoresFiltros.Igual, new TField("S", "empleado"));
                     jSU.Where(new TField("AC", "Numero"), OperadoresFiltros.Igual, new TField("S", "Numero"));
@@ -1512,20 +1512,20 @@ namespace WELVAVEX.Planillas
                 // code does not read any returned rows.
                 sp.ResultData = true;
                 sp.SpName = "RH_AplicarVacaciones";
-                sp.Param(new TValue(Empresa), TTipoParamSP.In);
-                sp.Param(new TValue(Empleado), TTipoParamSP.In);
-                sp.Param(new TValue(Comentario), TTipoParamSP.In);
-                sp.Param(new TValue(SalDia), TTipoParamSP.In);
-                sp.Param(new TValue(DiasNoLab), TTipoParamSP.In);
-                sp.Param(new TValue(DiasVaca), TTipoParamSP.In);
-                sp.Param(new TValue(TAP_Vacaciones), TTipoParamSP.In);
-                sp.Param(new TValue(Dias), TTipoParamSP.In);
+                sp.Param(new TValue(Empresa), TTipoParamSP.Input);
+                sp.Param(new TValue(Empleado), TTipoParamSP.Input);
+                sp.Param(new TValue(Comentario), TTipoParamSP.Input);
+                sp.Param(new TValue(SalDia), TTipoParamSP.Input);
+                sp.Param(new TValue(DiasNoLab), TTipoParamSP.Input);
+                sp.Param(new TValue(DiasVaca), TTipoParamSP.Input);
+                sp.Param(new TValue(TAP_Vacaciones), TTipoParamSP.Input);
+                sp.Param(new TValue(Dias), TTipoParamSP.Input);
                 // Desde and Hasta are passed as text, and their format is whatever the caller
                 // supplies.
-                sp.Param(new TValue(Desde), TTipoParamSP.In);
-                sp.Param(new TValue(Hasta), TTipoParamSP.In);
-                sp.Param(new TValue(NumeroAP), TTipoParamSP.In);
-                sp.Param(new TValue(idDetalleAP), TTipoParamSP.In);
+                sp.Param(new TValue(Desde), TTipoParamSP.Input);
+                sp.Param(new TValue(Hasta), TTipoParamSP.Input);
+                sp.Param(new TValue(NumeroAP), TTipoParamSP.Input);
+                sp.Param(new TValue(idDetalleAP), TTipoParamSP.Input);
                 // The result is whatever Execute reports. A false return without an exception
                 // leaves MsgError untouched.
                 Resultado = sp.Execute();

@@ -55,7 +55,7 @@ namespace WELVAVEX.Planillas
                 qConsulta.Where(new TField("L", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
                 // Both bounds build the same Ano*100+Mes key, one through the expression objects
                 // and one as raw SQL; changing one without the other shifts the period window.
-                qConsulta.Where(new TCast(new TExpOperation(new TExpOperation(new TField("L", "Ano"), OperacionExp.Multiplicacion, new TValue(100)), OperacionExp.Suma, new TField("L", "Mes")), TypeField.Int), OperadoresFiltros.Mayor, new TValue(Desde));
+                qConsulta.Where(new TCast(new TExpOperation(new TExpOperation(new TField("L", "Ano"), OperacionExp.Mult, new TValue(100)), OperacionExp.Suma, new TField("L", "Mes")), TypeField.Int), OperadoresFiltros.Mayor, new TValue(Desde));
                 qConsulta.Where(new TField("", "Cast((L.Ano * 100) + L.mes as int)"), OperadoresFiltros.MenorOIgual, new TValue(Hasta));
 
                 if (qConsulta.Open())
@@ -116,18 +116,18 @@ namespace WELVAVEX.Planillas
                 // Maps month 1 to 12 to a Spanish month name joined with the year by " - ", giving
                 // "Marzo - 2024"-style labels; other month values match no branch.
                 TCase periodo = new TCase(new TField("L", "Mes"), "Periodo");
-                periodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
-                periodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("L", "Ano"), TypeField.NVCHAR), " - "));
+                periodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
+                periodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("L", "Ano"), TypeField.Varchar), " - "));
 
                 TQuery qConsulta = new TQuery(_Transaccion.Conexion);
                 qConsulta.Selected(new TField("L", "Empleado"));
@@ -136,8 +136,8 @@ namespace WELVAVEX.Planillas
                 qConsulta.Selected(new TField("L", "Ano"));
                 // Placeholder zero columns keep the row shape of getColillaAguinaldo so the same
                 // record-loading code reads them.
-                qConsulta.Selected(new TCast(new TValue("0.0"), TypeField.BigInt, "Acumulado"));
-                qConsulta.Selected(new TCast(new TValue("0.0"), TypeField.BigInt, "Aguinaldo"));
+                qConsulta.Selected(new TCast(new TValue("0.0"), TypeField.Int, "Acumulado"));
+                qConsulta.Selected(new TCast(new TValue("0.0"), TypeField.Int, "Aguinaldo"));
                 qConsulta.Selected(periodo);
                 qConsulta.From(new TFrom("Pl_LibroSalarios", "L", true));
                 qConsulta.Where(new TField("L", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
@@ -149,14 +149,14 @@ namespace WELVAVEX.Planillas
                     qConsulta.Where(new TField("L", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
-                qConsulta.Where(new TField("L", "Ano"), OperadoresFiltros.Distinto, null);
-                qConsulta.Where(new TField("L", "Mes"), OperadoresFiltros.Distinto, null);
+                qConsulta.Where(new TField("L", "Ano"), OperadoresFiltros.Diferente, null);
+                qConsulta.Where(new TField("L", "Mes"), OperadoresFiltros.Diferente, null);
                 // Both period ends are inclusive here, unlike getColillaAguinaldo; from 2024/1 to
                 // 2024/12 gives keys 202401 through 202412.
-                qConsulta.Where(new TField("", "(L.Ano*100)+ L.Mes between (" + pParam.Anno.ToString() + " * 100 + " + pParam.Mes.ToString() + ") and (" + pParam.Anno2.ToString() + " * 100 + " + pParam.Mes2.ToString() + ") and L.Empleado "), OperadoresFiltros.Distinto, null);
+                qConsulta.Where(new TField("", "(L.Ano*100)+ L.Mes between (" + pParam.Anno.ToString() + " * 100 + " + pParam.Mes.ToString() + ") and (" + pParam.Anno2.ToString() + " * 100 + " + pParam.Mes2.ToString() + ") and L.Empleado "), OperadoresFiltros.Diferente, null);
                 // Year then month ascending keeps each employee's lines in calendar order.
-                qConsulta.OrdenBy("L", "Ano", TipoOrden.ASC);
-                qConsulta.OrdenBy("L", "Mes", TipoOrden.ASC);
+                qConsulta.OrdenBy("L", "Ano", TipoOrden.Ascendente);
+                qConsulta.OrdenBy("L", "Mes", TipoOrden.Ascendente);
                 if(qConsulta.Open())
                 {
                     if (qConsulta.RowCount > 0)

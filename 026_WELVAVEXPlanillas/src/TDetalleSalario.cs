@@ -36,9 +36,9 @@ namespace WELVAVEX.Planillas
             {
                 // The join matches on company as well as on id, so a concept id is resolved only
                 // within the employee's own company.
-                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner_Join, "PL_Ingresos_Deducciones", "I");
-                jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Equal, new TField("I", "empresa"));
-                jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Equal, new TField("I", "id"));
+                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner, "PL_Ingresos_Deducciones", "I");
+                jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("I", "id"));
 
                 // Each line carries its amount in one of two columns: Tipo "I" puts Monto under
                 // Ingreso, anything else yields 0 there.
@@ -64,16 +64,16 @@ namespace WELVAVEX.Planillas
                 bdQuery.From(new TFrom("PL_SalarioHisto", "A", true));
                 bdQuery.From(jIngresoDeduccion);
 
-                bdQuery.Where(new TField("A", "empleado"), OperadoresFiltros.Equal, new TValue(empleado_id));
-                bdQuery.Where(new TField("A", "empresa"), OperadoresFiltros.Equal, new TValue(empresa_id));
-                bdQuery.Where(new TField("A", "tipoPlanilla"), OperadoresFiltros.Equal, new TValue(tipoPlanilla));
+                bdQuery.Where(new TField("A", "empleado"), OperadoresFiltros.Igual, new TValue(empleado_id));
+                bdQuery.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(empresa_id));
+                bdQuery.Where(new TField("A", "tipoPlanilla"), OperadoresFiltros.Igual, new TValue(tipoPlanilla));
                 // nomina arrives as text and must hold an integer; a non-numeric value throws here
                 // and ends in the catch, returning false.
-                bdQuery.Where(new TField("A", "NumNomina"), OperadoresFiltros.Equal,  new TValue(Convert.ToInt32(nomina)));
+                bdQuery.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual,  new TValue(Convert.ToInt32(nomina)));
                 // Descending on Tipo lists "I" lines before "D" lines, so earnings print above
                 // deductions, each group ordered by concept id.
-                bdQuery.OrdenBy(new TField("A", "Tipo"), TipoOrden.Descending);
-                bdQuery.OrdenBy(new TField("A", "IngresoDeduccion"), TipoOrden.Ascending);
+                bdQuery.OrdenBy(new TField("A", "Tipo"), TipoOrden.Descendente);
+                bdQuery.OrdenBy(new TField("A", "IngresoDeduccion"), TipoOrden.Ascendente);
 
                 if (bdQuery.Open())
                 {
@@ -134,12 +134,12 @@ namespace WELVAVEX.Planillas
             try
             {
 
-                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner_Join, "PL_Ingresos_Deducciones", "I");
-                jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Equal, new TField("I", "empresa"));
-                jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Equal, new TField("I", "id"));
+                TJoin jIngresoDeduccion = new TJoin(TTipoJoin.Inner, "PL_Ingresos_Deducciones", "I");
+                jIngresoDeduccion.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                jIngresoDeduccion.Where(new TField("A", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("I", "id"));
                 // Unlike the display query, this join also requires the concept's own Tipo to
                 // match the line's Tipo.
-                jIngresoDeduccion.Where(new TField("A", "Tipo"), OperadoresFiltros.Equal, new TField("I", "Tipo"));
+                jIngresoDeduccion.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
 
                 TCase Ingreso = new TCase(new TField("A", "Tipo"), new TValue("0"), "Ingreso");
                 Ingreso.AddWhen(new TValue("I"), new TField("A", "Monto"));
@@ -179,18 +179,18 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    bdQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Equal, new TValue(pParam.Empresa));
+                    bdQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    bdQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.Equal, new TValue(pParam.Empleado));
+                    bdQuery.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
                 if (pParam.TipoColilla == "SHI")
                 {
                     if (pParam.NumNomina > 0)
                     {
-                        bdQuery.Where(new TField("A", "NumNomina"), OperadoresFiltros.Equal, new TValue(pParam.NumNomina));
+                        bdQuery.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(pParam.NumNomina));
                     }
 
                     //Colillas Historico
@@ -198,11 +198,11 @@ namespace WELVAVEX.Planillas
                     {
                         if (pParam.Anno > 0)
                         {
-                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Year, ""), OperadoresFiltros.Equal, new TValue(pParam.Anno));
+                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.YYYY, ""), OperadoresFiltros.Igual, new TValue(pParam.Anno));
                         }
                         if (pParam.Mes > 0)
                         {
-                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.Month, ""), OperadoresFiltros.Equal, new TValue(pParam.Mes));
+                            bdQuery.Where(new TDatePart(new TField("A", "Hasta"), PartOfDate.MM, ""), OperadoresFiltros.Igual, new TValue(pParam.Mes));
                         }
                     }
                 }
@@ -210,7 +210,7 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.TipoPlanilla > 0)
                 {
-                    bdQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Equal, new TValue(pParam.TipoPlanilla));
+                    bdQuery.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
 
                 // No ORDER BY is set here, so row order is whatever the database returns; callers

@@ -46,10 +46,10 @@ namespace WELVAVEX.Planillas
                 _Qry.SetValue("Documento_Usuario_Inactiva", new TValue(Cols.Documento_Usuario_Inactiva));
                 _Qry.SetValue("Documento_Motivo_Anula", new TValue(Cols.Documento_Motivo_Anula));
                 _Qry.SetValue("Documento_Ubicacion_Guardado", new TValue(Cols.Documento_Ubicacion_Guardado));
-                _Qry.Where(new TField("Empresa"), OperadoresFiltros.Equal, new TValue(Cols.Empresa));
-                _Qry.Where(new TField("Empleado"), OperadoresFiltros.Equal, new TValue(Cols.Empleado));
-                _Qry.Where(new TField("Documento_Nombre"), OperadoresFiltros.Equal, new TValue(Cols.Documento_Nombre));
-                _Qry.Where(new TField("Numero_Pension"), OperadoresFiltros.Equal, new TValue(Cols.Numero_Pension));
+                _Qry.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Qry.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                _Qry.Where(new TField("Documento_Nombre"), OperadoresFiltros.Igual, new TValue(Cols.Documento_Nombre));
+                _Qry.Where(new TField("Numero_Pension"), OperadoresFiltros.Igual, new TValue(Cols.Numero_Pension));
                 if (!_Qry.Execute())
                 {
                     Metodos.Save_Msg(this, _Qry.MSG_Error, "Modificar");
@@ -79,10 +79,10 @@ namespace WELVAVEX.Planillas
                 bool Result = true;
                 TDelete _Qry = new TDelete(_Transaccion.Conexion);
                 _Qry.Table = "PL_DocumentosEmbPension";
-                _Qry.Where(new TField("Empresa"), OperadoresFiltros.Equal, new TValue(Cols.Empresa));
-                _Qry.Where(new TField("Empleado"), OperadoresFiltros.Equal, new TValue(Cols.Empleado));
-                _Qry.Where(new TField("Documento_Nombre"), OperadoresFiltros.Equal, new TValue(Cols.Documento_Nombre));
-                _Qry.Where(new TField("Numero_Pension"), OperadoresFiltros.Equal, new TValue(Cols.Numero_Pension));
+                _Qry.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Qry.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                _Qry.Where(new TField("Documento_Nombre"), OperadoresFiltros.Igual, new TValue(Cols.Documento_Nombre));
+                _Qry.Where(new TField("Numero_Pension"), OperadoresFiltros.Igual, new TValue(Cols.Numero_Pension));
                 if (!_Qry.Execute())
                 {
                     Metodos.Save_Msg(this, _Qry.MSG_Error, "Eliminar");
@@ -124,10 +124,10 @@ namespace WELVAVEX.Planillas
                 _Qry.Selected(new TField("A", "Documento_Motivo_Anula"));
                 _Qry.Selected(new TField("A", "Documento_Ubicacion_Guardado"));
                 _Qry.From(new TFrom("PL_DocumentosEmbPension", "A", true));
-                _Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Equal, new TValue(Cols.Empresa));
-                _Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Equal, new TValue(Cols.Empleado));
-                _Qry.Where(new TField("A", "Documento_Nombre"), OperadoresFiltros.Equal, new TValue(Cols.Documento_Nombre));
-                _Qry.Where(new TField("A", "Numero_Pension"), OperadoresFiltros.Equal, new TValue(Cols.Numero_Pension));
+                _Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                _Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                _Qry.Where(new TField("A", "Documento_Nombre"), OperadoresFiltros.Igual, new TValue(Cols.Documento_Nombre));
+                _Qry.Where(new TField("A", "Numero_Pension"), OperadoresFiltros.Igual, new TValue(Cols.Numero_Pension));
                 if (_Qry.Open())
                 {
                     if (_Qry.RowCount > 0)
@@ -214,15 +214,15 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                TJoin jEmpleado = new TJoin(TTipoJoin.Inner_Join, "PL_Empleados", "E");
-                jEmpleado.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Equal, new TField("E", "Empresa"));
-                jEmpleado.Where(new TField("DEP", "Empleado"), OperadoresFiltros.Equal, new TField("E", "Empleado"));
+                TJoin jEmpleado = new TJoin(TTipoJoin.Inner, "PL_Empleados", "E");
+                jEmpleado.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                jEmpleado.Where(new TField("DEP", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
-                TJoin jPensiones = new TJoin(TTipoJoin.Inner_Join, "PL_EmbargosPensiones", "AP");
-                jPensiones.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Equal, new TField("AP", "Empresa"));
+                TJoin jPensiones = new TJoin(TTipoJoin.Inner, "PL_EmbargosPensiones", "AP");
+                jPensiones.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Igual, new TField("AP", "Empresa"));
                 // The document's Numero_Pension is matched against the Embargo column of the
                 // garnishment table, within the same company.
-                jPensiones.Where(new TField("DEP", "Numero_Pension"), OperadoresFiltros.Equal, new TField("AP", "Embargo"));
+                jPensiones.Where(new TField("DEP", "Numero_Pension"), OperadoresFiltros.Igual, new TField("AP", "Embargo"));
 
                 TQuery _Qry = new TQuery(_Transaccion.Conexion);
                 _Qry.Selected(new TField("DEP", "Empresa"));
@@ -248,38 +248,38 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    _Qry.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Equal, new TValue(pParam.Empresa));
+                    _Qry.Where(new TField("DEP", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Empleado > 0)
                 {
-                    _Qry.Where(new TField("DEP", "Empleado"), OperadoresFiltros.Equal, new TValue(pParam.Empleado));
+                    _Qry.Where(new TField("DEP", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
                 if (pParam.Nombre != null && pParam.Nombre != "")
                 {
-                    _Qry.Where(new TField("DEP", "Documento_Nombre"), OperadoresFiltros.Equal, new TValue(pParam.Nombre));
+                    _Qry.Where(new TField("DEP", "Documento_Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
 
                 // Numero must be a whole number; a non-numeric value throws in int.Parse and the
                 // method returns false through the catch. Zero or negative numbers add no filter.
                 if (pParam.Numero != null && pParam.Numero != "" && int.Parse(pParam.Numero) > 0)
                 {
-                    _Qry.Where(new TField("DEP", "Numero_Pension"), OperadoresFiltros.Equal, new TValue(pParam.Numero));
+                    _Qry.Where(new TField("DEP", "Numero_Pension"), OperadoresFiltros.Igual, new TValue(pParam.Numero));
                 }
 
                 if (pParam.EstadoDoc != null && pParam.EstadoDoc != "")
                 {
-                    _Qry.Where(new TField("DEP", "Documento_Estado"), OperadoresFiltros.Equal, new TValue(pParam.EstadoDoc));
+                    _Qry.Where(new TField("DEP", "Documento_Estado"), OperadoresFiltros.Igual, new TValue(pParam.EstadoDoc));
                 }
 
                 if (pParam.Descripcion != null && pParam.Descripcion != "")
                 {
-                    _Qry.Where(new TField("DEP", "Documento_Descripcion"), OperadoresFiltros.Equal, new TValue(pParam.Descripcion));
+                    _Qry.Where(new TField("DEP", "Documento_Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
                 }
 
                 // Oldest documents first, by creation date.
-                _Qry.OrdenBy("DEP", "Documento_Fecha_Creacion", TipoOrden.Ascending);
+                _Qry.OrdenBy("DEP", "Documento_Fecha_Creacion", TipoOrden.Ascendente);
 
                 if (_Qry.Open())
                 {

@@ -51,9 +51,9 @@ namespace WELVAVEX.Planillas
                 // The server date is used rather than a client value, so the stamp does not depend
                 // on the workstation clock.
                 Mov.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                Mov.Where(new TField("Empresa"), OperadoresFiltros.Igu, new TValue(Cols.Empresa));
-                Mov.Where(new TField("Empleado"), OperadoresFiltros.Igu, new TValue(Cols.Empleado));
-                Mov.Where(new TField("Embargo"), OperadoresFiltros.Igu, new TValue(Cols.Embargo));
+                Mov.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Mov.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Mov.Where(new TField("Embargo"), OperadoresFiltros.Igual, new TValue(Cols.Embargo));
 
                 if (!Mov.Execute())
                 {
@@ -83,9 +83,9 @@ namespace WELVAVEX.Planillas
                 bool vR = true;
                 TDelete Mov = new TDelete(_Transaccion.Conexion);
                 Mov.Table = "pl_EmbargosPensiones";
-                Mov.Where(new TField("Empresa"), OperadoresFiltros.Igu, new TValue(Cols.Empresa));
-                Mov.Where(new TField("Empleado"), OperadoresFiltros.Igu, new TValue(Cols.Empleado));
-                Mov.Where(new TField("Embargo"), OperadoresFiltros.Igu, new TValue(Cols.Embargo));
+                Mov.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Mov.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Mov.Where(new TField("Embargo"), OperadoresFiltros.Igual, new TValue(Cols.Embargo));
                 if (!Mov.Execute())
                 {
                     WELVAVEX.Mensajes.Metodos.Save_Msg(this, Mov.MSG_Error, "Eliminar");
@@ -108,9 +108,9 @@ namespace WELVAVEX.Planillas
             {
                 // The inner join to Pl_Empleados on Empresa and Empleado drops any garnishment
                 // whose employee row is missing, so ListKey reports it as not found.
-                TJoin Emp = new TJoin(TTipoJoin.InnerJoin, "Pl_Empleados", "E");
-                Emp.Where(new TField("E", "Empresa"), OperadoresFiltros.Igu, new TField("A", "Empresa"));
-                Emp.Where(new TField("E", "Empleado"), OperadoresFiltros.Igu, new TField("A", "Empleado"));
+                TJoin Emp = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
+                Emp.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Emp.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 TQuery Qry = new TQuery(_Transaccion.Conexion);
                 Qry.Selected(new TField("A", "Empresa"));
@@ -142,9 +142,9 @@ namespace WELVAVEX.Planillas
                 Qry.From(new TFrom("pl_EmbargosPensiones", "A", true));
                 Qry.From(Emp);
 
-                Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igu, new TValue(Cols.Empresa));
-                Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igu, new TValue(Cols.Empleado));
-                Qry.Where(new TField("A", "Embargo"), OperadoresFiltros.Igu, new TValue(Cols.Embargo));
+                Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                Qry.Where(new TField("A", "Embargo"), OperadoresFiltros.Igual, new TValue(Cols.Embargo));
 
                 if (Qry.Open())
                 {
@@ -306,23 +306,23 @@ namespace WELVAVEX.Planillas
                 // With none set, every garnishment in the table is returned.
                 if (pParam.Empresa > 0)
                 {
-                    Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igu, new TValue(pParam.Empresa));
+                    Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igu, new TValue(pParam.Empleado));
+                    Qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.Id > 0)
                 {
-                    Qry.Where(new TField("A", "Embargo"), OperadoresFiltros.Igu, new TValue(pParam.Id));
+                    Qry.Where(new TField("A", "Embargo"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 if (pParam.Tipo != null && pParam.Tipo != "")
                 {
-                    Qry.Where(new TField("A", "Tipo"), OperadoresFiltros.Igu, new TValue(pParam.Tipo));
+                    Qry.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.Tipo));
                 }
                 if (pParam.EstadoDoc != null && pParam.EstadoDoc != "")
                 {
-                    Qry.Where(new TField("A", "Estado"), OperadoresFiltros.Igu, new TValue(pParam.EstadoDoc));
+                    Qry.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(pParam.EstadoDoc));
                 }
                 if (Qry.Open())
                 {
@@ -371,9 +371,9 @@ namespace WELVAVEX.Planillas
                 TCase Falt = new TCase(new TField("A", "Tipo"), new TField("A", "Monto_pagar"), "MontoFaltante");
                 Falt.AddWhen(new TValue("EM"), new TField("A", "Monto_Restante"));
 
-                TJoin Emp = new TJoin(TTipoJoin.InnerJoin, "Pl_Empleados", "E");
-                Emp.Where(new TField("E", "Empresa"), OperadoresFiltros.Igu, new TField("A", "Empresa"));
-                Emp.Where(new TField("E", "Empleado"), OperadoresFiltros.Igu, new TField("A", "Empleado"));
+                TJoin Emp = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
+                Emp.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Emp.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 TQuery Qry = new TQuery(_Transaccion.Conexion);
                 Qry.Selected(new TField("A", "Empresa"));
@@ -401,12 +401,12 @@ namespace WELVAVEX.Planillas
                 Qry.From(new TFrom("pl_EmbargosPensiones", "A", true));
                 Qry.From(Emp);
 
-                Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igu, new TValue(Cols.Empresa));
+                Qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
                 // These two filters carry no operator or value, so Empleado and Embargo are passed
                 // to the query builder without the equality filters used for Empresa and Estado.
                 Qry.Where(new TField("A", "Empleado"));
                 Qry.Where(new TField("A", "Embargo"));
-                Qry.Where(new TField("A", "Estado"), OperadoresFiltros.Igu, new TValue(Cols.Estado));
+                Qry.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(Cols.Estado));
                 // Ordering by the computed alias NomCompleto with an empty table prefix lets rows
                 // sort by the employee's full name, then by employee number and type.
                 Qry.OrdenBy("", "NomCompleto");

@@ -38,12 +38,12 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("RH_Autogestion", true));
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                query.Where(new TField("Gestion_Tipo"), OperadoresFiltros._igual_, new TValue("VA"));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros._diferente_, new TValue("FI"));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros._diferente_, new TValue("RE"));
-                query.Where(new TField("Gestion_Estado"), OperadoresFiltros._diferente_, new TValue("EL"));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                query.Where(new TField("Gestion_Tipo"), OperadoresFiltros.Igual, new TValue("VA"));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("FI"));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("RE"));
+                query.Where(new TField("Gestion_Estado"), OperadoresFiltros.Diferente, new TValue("EL"));
 
 
                 if (query.Open())
@@ -74,9 +74,9 @@ namespace WELVAVEX.Planillas
 
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "PL_FotoEmpleado", "B");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("B", "Empresa"));
-                j.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("B", "Empleado"));
+                j = new TJoin(TTipoJoin.Left, "PL_FotoEmpleado", "B");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                j.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("B", "Empleado"));
 
                 TQuery query = new TQuery(this._Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -117,19 +117,19 @@ namespace WELVAVEX.Planillas
                
                 if (pEmail != "")
                 {
-                    query.Where(new TField("A", "Email"), OperadoresFiltros._igual_, new TValue(pEmail));
+                    query.Where(new TField("A", "Email"), OperadoresFiltros.Igual, new TValue(pEmail));
                 }
                 else
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
                 }
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
                 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("E", "ID"));
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("TP", "Empresa"));
-                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("TP", "TipoPlanilla"));
-                query.Where( new TField( "P", "Empresa" ), OperadoresFiltros._igual_, new TField( "A", "Empresa" ) );
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "ID"));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("TP", "Empresa"));
+                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("TP", "TipoPlanilla"));
+                query.Where( new TField( "P", "Empresa" ), OperadoresFiltros.Igual, new TField( "A", "Empresa" ) );
 
                 if (query.Open())
                 {
@@ -222,55 +222,55 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("PL_Empleados", "A", true));
 
-                TJoin j = new TJoin(TTipoJoin.InnerJoin, "pl_TipoPlanilla", "B");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("B", "Empresa"));
-                j.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("B", "TipoPlanilla"));
+                TJoin j = new TJoin(TTipoJoin.Inner, "pl_TipoPlanilla", "B");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                j.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("B", "TipoPlanilla"));
                 query.From(j);
 
                 if (pTipoArchivo == 2)
                 {
-                    TJoin j1 = new TJoin(TTipoJoin.InnerJoin, "pl_SalarioAdelanto", "C");
-                    j1.Where( new TField( "A", "Empresa" ), OperadoresFiltros._igual_, new TField( "C", "Empresa" ) );
-                    j1.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("C", "Empleado"));
-                    j1.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("C", "TipoPlanilla"));
-                    j1.Where(new TField("B", "NumNomina"), OperadoresFiltros._igual_, new TField("C", "NumNomina"));
+                    TJoin j1 = new TJoin(TTipoJoin.Inner, "pl_SalarioAdelanto", "C");
+                    j1.Where( new TField( "A", "Empresa" ), OperadoresFiltros.Igual, new TField( "C", "Empresa" ) );
+                    j1.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("C", "Empleado"));
+                    j1.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("C", "TipoPlanilla"));
+                    j1.Where(new TField("B", "NumNomina"), OperadoresFiltros.Igual, new TField("C", "NumNomina"));
                     query.From(j1);
                 }
                 else if( pTipoArchivo == 3)
                 {
-                    TJoin j1 = new TJoin(TTipoJoin.InnerJoin, "pl_Aguinaldo", "C");
-                    j1.Where( new TField( "A", "Empresa" ), OperadoresFiltros._igual_, new TField( "C", "Empresa" ) );
-                    j1.Where( new TField( "A", "Empleado" ), OperadoresFiltros._igual_, new TField( "C", "Empleado" ) );
-                    j1.Where( new TField( "A", "TipoPlanilla" ), OperadoresFiltros._igual_, new TField( "C", "TipoPlanilla" ) );
-                    j1.Where( new TField( "C", "Ano" ), OperadoresFiltros._igual_, new TValue(Ano));
-                    j1.Where( new TField( "C", "Meses" ), OperadoresFiltros._igual_, new TValue( 11 ) );
+                    TJoin j1 = new TJoin(TTipoJoin.Inner, "pl_Aguinaldo", "C");
+                    j1.Where( new TField( "A", "Empresa" ), OperadoresFiltros.Igual, new TField( "C", "Empresa" ) );
+                    j1.Where( new TField( "A", "Empleado" ), OperadoresFiltros.Igual, new TField( "C", "Empleado" ) );
+                    j1.Where( new TField( "A", "TipoPlanilla" ), OperadoresFiltros.Igual, new TField( "C", "TipoPlanilla" ) );
+                    j1.Where( new TField( "C", "Ano" ), OperadoresFiltros.Igual, new TValue(Ano));
+                    j1.Where( new TField( "C", "Meses" ), OperadoresFiltros.Igual, new TValue( 11 ) );
                     query.From( j1 );
                 }
                 else if (pTipoArchivo == 4)
                 {
-                    TJoin j1 = new TJoin(TTipoJoin.InnerJoin, "pl_Bono14", "C");
-                    j1.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("C", "Empresa"));
-                    j1.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("C", "Empleado"));
-                    j1.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("C", "TipoPlanilla"));
-                    j1.Where(new TField("C", "Ano"), OperadoresFiltros._igual_, new TValue(Ano));
+                    TJoin j1 = new TJoin(TTipoJoin.Inner, "pl_Bono14", "C");
+                    j1.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                    j1.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("C", "Empleado"));
+                    j1.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("C", "TipoPlanilla"));
+                    j1.Where(new TField("C", "Ano"), OperadoresFiltros.Igual, new TValue(Ano));
                     if( pTipoBanco.Equals( "BIND" ) )
-                        j1.Where( new TField( "C", "Meses" ), OperadoresFiltros._igual_, new TValue( 6 ) );
+                        j1.Where( new TField( "C", "Meses" ), OperadoresFiltros.Igual, new TValue( 6 ) );
                     else
-                        j1.Where(new TField("C", "Meses"), OperadoresFiltros._igual_, new TValue(11));
+                        j1.Where(new TField("C", "Meses"), OperadoresFiltros.Igual, new TValue(11));
                     query.From(j1);
                 }
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TValue(pTipoPlanilla));
-                query.Where(new TField("A", "TipoBanco"), OperadoresFiltros._igual_, new TValue(pTipoBanco));
-                query.Where(new TField("A", "Tipopago"), OperadoresFiltros._igual_, new TValue(2));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pTipoPlanilla));
+                query.Where(new TField("A", "TipoBanco"), OperadoresFiltros.Igual, new TValue(pTipoBanco));
+                query.Where(new TField("A", "Tipopago"), OperadoresFiltros.Igual, new TValue(2));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
 
                 if (pTipoArchivo == 1)
                 {
-                    query.Where(new TField("", "ISNULL(incapacitado, 0)", "incapacitado"), OperadoresFiltros._diferente_, new TValue("0"));
+                    query.Where(new TField("", "ISNULL(incapacitado, 0)", "incapacitado"), OperadoresFiltros.Diferente, new TValue("0"));
                 }
-                query.OrdenBy("", "NomCompleto2", TipoOrden._Asc);
+                query.OrdenBy("", "NomCompleto2", TipoOrden.Ascendente);
 
                 if (query.Open())
                 {
@@ -302,9 +302,9 @@ namespace WELVAVEX.Planillas
             TQuery query = new TQuery(this._Transaccion.Conexion);
             query.Selected(new TField("A", "Empresa"));
             query.From(new TFrom("PL_Empleados", "A", true));
-            query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(this.cols.Empresa));
-            query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(this.cols.Empleado));
-            query.Where(new TField("A", "Password"), OperadoresFiltros._igual_, new TValue(pPassword));
+            query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.cols.Empresa));
+            query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(this.cols.Empleado));
+            query.Where(new TField("A", "Password"), OperadoresFiltros.Igual, new TValue(pPassword));
 
             if (query.Open())
             {
@@ -326,8 +326,8 @@ namespace WELVAVEX.Planillas
             update.SetValue("Password", new TValue(pPassword));
             update.SetValue("CambiaPassword", new TValue(0));
 
-            update.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(this.cols.Empresa));
-            update.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(this.cols.Empleado));
+            update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.cols.Empresa));
+            update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(this.cols.Empleado));
 
             if (update.Execute())
             {
@@ -361,8 +361,8 @@ namespace WELVAVEX.Planillas
             update.SetValue("Password", new TValue(Usuario.Encriptar(password, true)));
             update.SetValue("CambiaPassword", new TValue(1));
 
-            update.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(this.cols.Empresa));
-            update.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(this.cols.Empleado));
+            update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.cols.Empresa));
+            update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(this.cols.Empleado));
 
             if (update.Execute())
             {
@@ -427,8 +427,8 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("RH_FotoEmpleado", "A", true));
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
                 if (query.Open())
                 {
                     if (query.RowCount > 0)
@@ -460,8 +460,8 @@ namespace WELVAVEX.Planillas
                 update.SetValue("UbicacionFotos", new TValue( cols.RHUbicacionFotos ));
                 update.SetValue("Fecha_Actualizacion", new TGetDate());
 
-                update.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                update.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                update.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                update.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (update.Execute())
                 {
@@ -504,13 +504,13 @@ namespace WELVAVEX.Planillas
                 TUpdate query = new TUpdate(base._Transaccion.Conexion);
                 query.Table = "Pl_Empleados";
 
-                query.SetValue("SalHora", new TExpOperation( new TField("SalarioBase"),OperacionExp._Division_, new TValue(cols.SalHora)));
-                query.SetValue("SalDia", new TExpOperation(new TField("SalarioBase"), OperacionExp._Division_, new TValue(cols.SalDia)));
+                query.SetValue("SalHora", new TExpOperation( new TField("SalarioBase"),OperacionExp.Div, new TValue(cols.SalHora)));
+                query.SetValue("SalDia", new TExpOperation(new TField("SalarioBase"), OperacionExp.Div, new TValue(cols.SalDia)));
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
-                query.Where(new TField("tipoJornada"), OperadoresFiltros._igual_, new TValue(cols.TipoJornada));
-                query.Where(new TField("estado"), OperadoresFiltros._igual_, new TValue(cols.Estado));
+                query.Where(new TField("tipoJornada"), OperadoresFiltros.Igual, new TValue(cols.TipoJornada));
+                query.Where(new TField("estado"), OperadoresFiltros.Igual, new TValue(cols.Estado));
 
                 if (!query.Execute())
                 {
@@ -634,8 +634,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue( "ReportaAJefe", new TValue( cols.ReportaAJefe ) );
 
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -667,8 +667,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -701,8 +701,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue( "Salario_Base_Extranjera", new TValue( cols.Salario_Base_Extranjera ) );
 
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -731,8 +731,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -760,8 +760,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Incapacitado  ", new TValue(cols.Incapacitado));
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -790,8 +790,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Categoria", new TValue(cols.Categoria));
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -820,8 +820,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -850,9 +850,9 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Usuario_Modifica", new TValue(cols.Usuario_Modifica));
                 query.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Empresa));
-                query.Where(new TField("ReportarA"), OperadoresFiltros._no_es_nulo_, null);
-                query.Where(new TField("ReportarA"), OperadoresFiltros._igual_, new TValue(ReportarA));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                query.Where(new TField("ReportarA"), OperadoresFiltros.No_Es_Nulo, null);
+                query.Where(new TField("ReportarA"), OperadoresFiltros.Igual, new TValue(ReportarA));
 
                 if (!query.Execute())
                 {
@@ -879,8 +879,8 @@ namespace WELVAVEX.Planillas
 
                 query.SetValue("Preliquidado", new TValue(cols.Preliquidado));
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -910,8 +910,8 @@ namespace WELVAVEX.Planillas
                 query.SetValue("Seccion", new TValue(cols.Seccion));
                 query.SetValue("Oficina", new TValue(cols.Oficina));
 
-                query.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
 
                 if (!query.Execute())
                 {
@@ -932,14 +932,14 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "PL_FotoEmpleado", "H");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("H", "Empresa"));
-                j.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("H", "Empleado"));
+                j = new TJoin(TTipoJoin.Left, "PL_FotoEmpleado", "H");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("H", "Empresa"));
+                j.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("H", "Empleado"));
 
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.LeftJoin, "RH_FotoEmpleado", "I");
-                j2.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("I", "Empresa"));
-                j2.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("I", "Empleado"));
+                j2 = new TJoin(TTipoJoin.Left, "RH_FotoEmpleado", "I");
+                j2.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                j2.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("I", "Empleado"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -1054,8 +1054,8 @@ namespace WELVAVEX.Planillas
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j);
                 query.From( j2 );
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(cols.Empleado));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(cols.Empleado));
                 if (query.Open())
                 {
                     if (query.RowCount > 0 )
@@ -1206,13 +1206,13 @@ namespace WELVAVEX.Planillas
         public int ValidaJornadaDec(ParamFilter pParam)
         {
             TJoin j;
-            j = new TJoin(TTipoJoin.InnerJoin, "Rh_AccionPersonal", "AP");
-            j.Where(new TField("AP", "Empresa"), OperadoresFiltros._igual_, new TField("E", "Empresa"));
-            j.Where(new TField("AP", "Empleado"), OperadoresFiltros._igual_, new TField("E", "Empleado"));
+            j = new TJoin(TTipoJoin.Inner, "Rh_AccionPersonal", "AP");
+            j.Where(new TField("AP", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+            j.Where(new TField("AP", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
             TJoin jTipoJornada;
-            jTipoJornada = new TJoin(TTipoJoin.InnerJoin, "Pl_TipoJornada", "TJ");
-            jTipoJornada.Where(new TField("TJ", "id"), OperadoresFiltros._igual_, new TField("E", "TipoJornada"));
+            jTipoJornada = new TJoin(TTipoJoin.Inner, "Pl_TipoJornada", "TJ");
+            jTipoJornada.Where(new TField("TJ", "id"), OperadoresFiltros.Igual, new TField("E", "TipoJornada"));
 
             TQuery query = new TQuery(_Transaccion.Conexion);
             query.Selected(new TCount(new TField("E", "Empleado"), "Total"));
@@ -1220,15 +1220,15 @@ namespace WELVAVEX.Planillas
             query.From(new TFrom("PL_Empleados", "E", true));
             query.From(j);
             query.From(jTipoJornada);
-            query.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
-            query.Where(new TField("E", "Empleado"), OperadoresFiltros._no_es_nulo_, null);
-            query.Where(new TField("E", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-            query.Where(new TField("AP", "Numero"), OperadoresFiltros._no_es_nulo_, null);
-            query.Where(new TField("AP", "Fecha"), OperadoresFiltros._igual_mayor_que_, new TValue(pParam.FechaDesde));
-            query.Where(new TField("AP", "Fecha"), OperadoresFiltros._menor_que_, new TValue(pParam.FechaHasta.AddDays(1)));
-            query.Where(new TField("AP", "Tipo"), OperadoresFiltros._igual_, new TValue("IC"));
-            query.Where(new TField("AP", "Estado"), OperadoresFiltros._en_lista_, new TConjunto("'A','P'"));
-            query.Where(new TCharIndex(".", new TConvertToString(new TExpOperation(new TField("TJ", "HorasPeriodo"), OperacionExp._Division_, new TField("TJ", "DiasPeriodo")), "108")), OperadoresFiltros._mayor_que_, new TValue(0));
+            query.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
+            query.Where(new TField("E", "Empleado"), OperadoresFiltros.No_Es_Nulo, null);
+            query.Where(new TField("E", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+            query.Where(new TField("AP", "Numero"), OperadoresFiltros.No_Es_Nulo, null);
+            query.Where(new TField("AP", "Fecha"), OperadoresFiltros.MayorOIgual, new TValue(pParam.FechaDesde));
+            query.Where(new TField("AP", "Fecha"), OperadoresFiltros.Menor, new TValue(pParam.FechaHasta.AddDays(1)));
+            query.Where(new TField("AP", "Tipo"), OperadoresFiltros.Igual, new TValue("IC"));
+            query.Where(new TField("AP", "Estado"), OperadoresFiltros.En, new TConjunto("'A','P'"));
+            query.Where(new TCharIndex(".", new TConvertToString(new TExpOperation(new TField("TJ", "HorasPeriodo"), OperacionExp.Div, new TField("TJ", "DiasPeriodo")), "108")), OperadoresFiltros.Mayor, new TValue(0));
 
             if (query.Open())
             {
@@ -1254,43 +1254,43 @@ namespace WELVAVEX.Planillas
 
 
                 TJoin j1;
-                j1 = new TJoin(TTipoJoin.InnerJoin, "PL_Puestos", "B");
-                j1.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("A", "Puesto"));
+                j1 = new TJoin(TTipoJoin.Inner, "PL_Puestos", "B");
+                j1.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("A", "Puesto"));
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.InnerJoin, "PL_TipoPlanilla", "C");
-                j2.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
+                j2 = new TJoin(TTipoJoin.Inner, "PL_TipoPlanilla", "C");
+                j2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
                 TJoin j3;
-                j3 = new TJoin(TTipoJoin.InnerJoin, "PL_Areas", "D");
-                j3.Where(new TField("D", "Id"), OperadoresFiltros._igual_, new TField("A", "Area"));
+                j3 = new TJoin(TTipoJoin.Inner, "PL_Areas", "D");
+                j3.Where(new TField("D", "Id"), OperadoresFiltros.Igual, new TField("A", "Area"));
                 TJoin j4;
-                j4 = new TJoin(TTipoJoin.InnerJoin, "PL_Departamentos", "E");
-                j4.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j4.Where(new TField("E", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j4.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("A", "Depto"));
+                j4 = new TJoin(TTipoJoin.Inner, "PL_Departamentos", "E");
+                j4.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j4.Where(new TField("E", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j4.Where(new TField("E", "Id"), OperadoresFiltros.Igual, new TField("A", "Depto"));
                 TJoin j5;
-                j5 = new TJoin(TTipoJoin.InnerJoin, "PL_Secciones", "F");
-                j5.Where(new TField("F", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j5.Where(new TField("F", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j5.Where(new TField("F", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j5.Where(new TField("F", "Id"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
+                j5 = new TJoin(TTipoJoin.Inner, "PL_Secciones", "F");
+                j5.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j5.Where(new TField("F", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j5.Where(new TField("F", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j5.Where(new TField("F", "Id"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
                 TJoin j6;
-                j6 = new TJoin(TTipoJoin.InnerJoin, "PL_Oficinas", "G");
-                j6.Where(new TField("G", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j6.Where(new TField("G", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j6.Where(new TField("G", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j6.Where(new TField("G", "Seccion"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
-                j6.Where(new TField("G", "Id"), OperadoresFiltros._igual_, new TField("A", "Oficina"));
+                j6 = new TJoin(TTipoJoin.Inner, "PL_Oficinas", "G");
+                j6.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j6.Where(new TField("G", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j6.Where(new TField("G", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j6.Where(new TField("G", "Seccion"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
+                j6.Where(new TField("G", "Id"), OperadoresFiltros.Igual, new TField("A", "Oficina"));
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "PL_FotoEmpleado", "H");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("H", "Empresa"));
-                j.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("H", "Empleado"));
+                j = new TJoin(TTipoJoin.Left, "PL_FotoEmpleado", "H");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("H", "Empresa"));
+                j.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("H", "Empleado"));
 
                 TJoin j2m;
-                j2m = new TJoin(TTipoJoin.LeftJoin, "RH_FotoEmpleado", "I");
-                j2m.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("I", "Empresa"));
-                j2m.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("I", "Empleado"));
+                j2m = new TJoin(TTipoJoin.Left, "RH_FotoEmpleado", "I");
+                j2m.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                j2m.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("I", "Empleado"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -1414,62 +1414,62 @@ namespace WELVAVEX.Planillas
                 
                 if (pParam.Empresa > 0)
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Id > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Id));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
 
                 if (pParam.Tipo != null && pParam.Tipo.Trim() != "")
                 {
-                    query.Where(new TField("A", "estado"), OperadoresFiltros._igual_, new TValue(pParam.Tipo.Trim()));
+                    query.Where(new TField("A", "estado"), OperadoresFiltros.Igual, new TValue(pParam.Tipo.Trim()));
                 }
 
                 if (pParam.Cedula != null && pParam.Cedula != "")
                 {
-                    query.Where(new TField("A", "Cedula"), OperadoresFiltros._igual_, new TValue(pParam.Cedula));
+                    query.Where(new TField("A", "Cedula"), OperadoresFiltros.Igual, new TValue(pParam.Cedula));
                 }
 
                 if (pParam.Nombre != null && pParam.Nombre != "")
                 {
-                    query.Where(new TField("A", "Nombre"), OperadoresFiltros._igual_, new TValue(pParam.Nombre));
+                    query.Where(new TField("A", "Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
 
                 if (pParam.Apellido1 != null && pParam.Apellido1 != "")
                 {
-                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros._igual_, new TValue(pParam.Apellido1));
+                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros.Igual, new TValue(pParam.Apellido1));
                 }
 
                 if (pParam.Area > 0)
                 {
-                    query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
 
                 if (pParam.Depto > 0)
                 {
-                    query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
 
                 if (pParam.Seccion > 0)
                 {
-                    query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
 
                 if (pParam.Oficina > 0)
                 {
-                    query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
 
                 if (pParam.Categoria > 0)
                 {
-                    query.Where(new TField("A", "Categoria"), OperadoresFiltros._igual_, new TValue(pParam.Categoria));
+                    query.Where(new TField("A", "Categoria"), OperadoresFiltros.Igual, new TValue(pParam.Categoria));
                 }
 
                 if (pParam.Puesto > 0)
                 {
-                    query.Where(new TField("A", "Puesto"), OperadoresFiltros._igual_, new TValue(pParam.Puesto));
+                    query.Where(new TField("A", "Puesto"), OperadoresFiltros.Igual, new TValue(pParam.Puesto));
                 }
 
                 if (query.Open())
@@ -1503,10 +1503,10 @@ namespace WELVAVEX.Planillas
                 List<TRegEmpleado> list = new List<TRegEmpleado>();
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "RH_AccionPersonal", "B");
-                j.Where(new TField("B", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j.Where(new TField("B", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                j.Where(new TField("B", "Tipo"), OperadoresFiltros._igual_, new TValue(TipoAccion));
+                j = new TJoin(TTipoJoin.Left, "RH_AccionPersonal", "B");
+                j.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                j.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TValue(TipoAccion));
                               
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
@@ -1608,9 +1608,9 @@ namespace WELVAVEX.Planillas
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j);
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Empresa));
-                query.Where(new TField("A", "estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("B", "Empleado"), OperadoresFiltros._es_nulo_, null);
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                query.Where(new TField("A", "estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("B", "Empleado"), OperadoresFiltros.Es_Nulo, null);
 
                 
                 if (query.Open())
@@ -1644,10 +1644,10 @@ namespace WELVAVEX.Planillas
                 List<TRegEmpleado> list = new List<TRegEmpleado>();
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "RH_AccionPersonal", "B");
-                j.Where(new TField("B", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j.Where(new TField("B", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                j.Where(new TField("B", "Tipo"), OperadoresFiltros._igual_, new TValue("CE"));
+                j = new TJoin(TTipoJoin.Left, "RH_AccionPersonal", "B");
+                j.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                j.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TValue("CE"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -1748,38 +1748,38 @@ namespace WELVAVEX.Planillas
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j);
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
-                query.Where(new TField("A", "estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("B", "Empleado"), OperadoresFiltros._es_nulo_, null);
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
+                query.Where(new TField("A", "estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("B", "Empleado"), OperadoresFiltros.Es_Nulo, null);
 
                 if (pParam.Area > 0)
                 {
-                    query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
 
                 if (pParam.Depto > 0)
                 {
-                    query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
 
                 if (pParam.Seccion > 0)
                 {
-                    query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
 
                 if (pParam.Oficina > 0)
                 {
-                    query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
 
                 if (pParam.Empleado > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
                 if (pParam.TipoPlanilla > 0)
                 {
-                    query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TValue(pParam.TipoPlanilla));
+                    query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
 
 
@@ -1816,29 +1816,29 @@ namespace WELVAVEX.Planillas
               
 
                 TJoin j1;
-                j1 = new TJoin(TTipoJoin.InnerJoin, "PL_Puestos", "B");
-                j1.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("A", "Puesto"));
+                j1 = new TJoin(TTipoJoin.Inner, "PL_Puestos", "B");
+                j1.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("A", "Puesto"));
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.InnerJoin, "PL_TipoPlanilla", "C");
-                j2.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
+                j2 = new TJoin(TTipoJoin.Inner, "PL_TipoPlanilla", "C");
+                j2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
 
                 TJoin j4;
-                j4 = new TJoin(TTipoJoin.LeftJoin, "PLMarca_Asignacion_Horario_x_Empleado", "D");
-                j4.Where(new TField("D", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j4.Where(new TField("D", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                j4.Where(new TField("D", "FechaInicial"), OperadoresFiltros._igual_mayor_que_, new TValue(pParam.FechaDesde));
-                j4.Where(new TField("D", "FechaFinal"), OperadoresFiltros._menor_o_igual_que_, new TValue(pParam.FechaHasta.AddDays(1)));
+                j4 = new TJoin(TTipoJoin.Left, "PLMarca_Asignacion_Horario_x_Empleado", "D");
+                j4.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j4.Where(new TField("D", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                j4.Where(new TField("D", "FechaInicial"), OperadoresFiltros.MayorOIgual, new TValue(pParam.FechaDesde));
+                j4.Where(new TField("D", "FechaFinal"), OperadoresFiltros.MenorOIgual, new TValue(pParam.FechaHasta.AddDays(1)));
 
                 TJoin j5;
-                j5 = new TJoin(TTipoJoin.LeftJoin, "PLMarca_Horario_Encabezado", "EH");
-                j5.Where(new TField("EH", "Empresa"), OperadoresFiltros._igual_, new TField("D", "Empresa"));
-                j5.Where(new TField("EH", "HorarioID"), OperadoresFiltros._igual_, new TField("D", "HorarioID"));
+                j5 = new TJoin(TTipoJoin.Left, "PLMarca_Horario_Encabezado", "EH");
+                j5.Where(new TField("EH", "Empresa"), OperadoresFiltros.Igual, new TField("D", "Empresa"));
+                j5.Where(new TField("EH", "HorarioID"), OperadoresFiltros.Igual, new TField("D", "HorarioID"));
 
                 TJoin j6;
-                j6 = new TJoin(TTipoJoin.InnerJoin, "PL_Oficinas", "E");
-                j6.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TField("E", "id"));
-                j6.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("E", "Empresa"));
+                j6 = new TJoin(TTipoJoin.Inner, "PL_Oficinas", "E");
+                j6.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TField("E", "id"));
+                j6.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
 
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
@@ -1864,10 +1864,10 @@ namespace WELVAVEX.Planillas
                 query.From(j6);
 
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
-                query.Where(new TField("A", "ReportarA"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("E", "Control_Marcas"), OperadoresFiltros._igual_, new TValue("1"));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
+                query.Where(new TField("A", "ReportarA"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("E", "Control_Marcas"), OperadoresFiltros.Igual, new TValue("1"));
 
                 if (query.Open())
                 {
@@ -1918,75 +1918,75 @@ namespace WELVAVEX.Planillas
 
 
                 TJoin jSalario;
-                jSalario = new TJoin( TTipoJoin.InnerJoin, "Pl_SalarioHisto", "SA" );
+                jSalario = new TJoin( TTipoJoin.Inner, "Pl_SalarioHisto", "SA" );
 
                 if (pParam.TipoColilla == "SAC")
                 {
-                    jSalario = new TJoin(TTipoJoin.InnerJoin, "Pl_SalarioActual", "SA");
-                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                    jSalario.Where(new TField("SA", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
-                    jSalario.Where(new TField("SA", "IngresoDeduccion"), OperadoresFiltros._no_es_nulo_, null);
-                    jSalario.Where(new TField("SA", "Tipo"), OperadoresFiltros._no_es_nulo_, null);
+                    jSalario = new TJoin(TTipoJoin.Inner, "Pl_SalarioActual", "SA");
+                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                    jSalario.Where(new TField("SA", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
+                    jSalario.Where(new TField("SA", "IngresoDeduccion"), OperadoresFiltros.No_Es_Nulo, null);
+                    jSalario.Where(new TField("SA", "Tipo"), OperadoresFiltros.No_Es_Nulo, null);
                 }
 
                 if (pParam.TipoColilla == "SHI")
                 {
-                    jSalario = new TJoin(TTipoJoin.InnerJoin, "Pl_SalarioHisto", "SA");
-                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                    jSalario.Where(new TField("SA", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
-                    jSalario.Where(new TField("SA", "IngresoDeduccion"), OperadoresFiltros._no_es_nulo_, null);
-                    jSalario.Where(new TField("SA", "Tipo"), OperadoresFiltros._no_es_nulo_, null);
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._no_es_nulo_, null);
+                    jSalario = new TJoin(TTipoJoin.Inner, "Pl_SalarioHisto", "SA");
+                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                    jSalario.Where(new TField("SA", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
+                    jSalario.Where(new TField("SA", "IngresoDeduccion"), OperadoresFiltros.No_Es_Nulo, null);
+                    jSalario.Where(new TField("SA", "Tipo"), OperadoresFiltros.No_Es_Nulo, null);
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.No_Es_Nulo, null);
                 }
 
                 if (pParam.TipoColilla == "SAD")
                 {
-                    jSalario = new TJoin(TTipoJoin.InnerJoin, "Pl_SalarioAdelanto", "SA");
-                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._no_es_nulo_, null);
+                    jSalario = new TJoin(TTipoJoin.Inner, "Pl_SalarioAdelanto", "SA");
+                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.No_Es_Nulo, null);
                 }
 
                 if (pParam.TipoColilla == "SAG")
                 {
-                    jSalario = new TJoin(TTipoJoin.InnerJoin, "Pl_Aguinaldo", "SA");
-                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._igual_, new TField("A", "Empleado"));
-                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros._no_es_nulo_, null);
+                    jSalario = new TJoin(TTipoJoin.Inner, "Pl_Aguinaldo", "SA");
+                    jSalario.Where(new TField("SA", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
+                    jSalario.Where(new TField("SA", "Empleado"), OperadoresFiltros.No_Es_Nulo, null);
                 }
 
 
                 TJoin j1;
-                j1 = new TJoin(TTipoJoin.InnerJoin, "PL_Puestos", "B");
-                j1.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("A", "Puesto"));
+                j1 = new TJoin(TTipoJoin.Inner, "PL_Puestos", "B");
+                j1.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("A", "Puesto"));
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.InnerJoin, "PL_TipoPlanilla", "C");
-                j2.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
+                j2 = new TJoin(TTipoJoin.Inner, "PL_TipoPlanilla", "C");
+                j2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
                 TJoin j3;
-                j3 = new TJoin(TTipoJoin.InnerJoin, "PL_Areas", "D");
-                j3.Where(new TField("D", "Id"), OperadoresFiltros._igual_, new TField("A", "Area"));
+                j3 = new TJoin(TTipoJoin.Inner, "PL_Areas", "D");
+                j3.Where(new TField("D", "Id"), OperadoresFiltros.Igual, new TField("A", "Area"));
                 TJoin j4;
-                j4 = new TJoin(TTipoJoin.InnerJoin, "PL_Departamentos", "E");
-                j4.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j4.Where(new TField("E", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j4.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("A", "Depto"));
+                j4 = new TJoin(TTipoJoin.Inner, "PL_Departamentos", "E");
+                j4.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j4.Where(new TField("E", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j4.Where(new TField("E", "Id"), OperadoresFiltros.Igual, new TField("A", "Depto"));
                 
                 TJoin j5;
-                j5 = new TJoin(TTipoJoin.InnerJoin, "PL_Secciones", "F");
-                j5.Where(new TField("F", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j5.Where(new TField("F", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j5.Where(new TField("F", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j5.Where(new TField("F", "Id"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
+                j5 = new TJoin(TTipoJoin.Inner, "PL_Secciones", "F");
+                j5.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j5.Where(new TField("F", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j5.Where(new TField("F", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j5.Where(new TField("F", "Id"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
                 TJoin j6;
-                j6 = new TJoin(TTipoJoin.InnerJoin, "PL_Oficinas", "G");
-                j6.Where(new TField("G", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j6.Where(new TField("G", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j6.Where(new TField("G", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j6.Where(new TField("G", "Seccion"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
-                j6.Where(new TField("G", "Id"), OperadoresFiltros._igual_, new TField("A", "Oficina"));
+                j6 = new TJoin(TTipoJoin.Inner, "PL_Oficinas", "G");
+                j6.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j6.Where(new TField("G", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j6.Where(new TField("G", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j6.Where(new TField("G", "Seccion"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
+                j6.Where(new TField("G", "Id"), OperadoresFiltros.Igual, new TField("A", "Oficina"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
 
@@ -2137,59 +2137,59 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Empleado > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
 
                 if (pParam.Cedula != null && pParam.Cedula != "")
                 {
-                    query.Where(new TField("A", "Cedula"), OperadoresFiltros._igual_, new TValue(pParam.Cedula));
+                    query.Where(new TField("A", "Cedula"), OperadoresFiltros.Igual, new TValue(pParam.Cedula));
                 }
 
                 if (pParam.Nombre != null && pParam.Nombre != "")
                 {
-                    query.Where(new TField("A", "Nombre"), OperadoresFiltros._igual_, new TValue(pParam.Nombre));
+                    query.Where(new TField("A", "Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
 
                 if (pParam.Apellido1 != null && pParam.Apellido1 != "")
                 {
-                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros._igual_, new TValue(pParam.Apellido1));
+                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros.Igual, new TValue(pParam.Apellido1));
                 }
 
                 if (pParam.Area > 0)
                 {
-                    query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
 
                 if (pParam.Depto > 0)
                 {
-                    query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
 
                 if (pParam.Seccion > 0)
                 {
-                    query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
 
                 if (pParam.Oficina > 0)
                 {
-                    query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
 
                 if (pParam.TipoColilla == "SAC" || pParam.TipoColilla == "SAD")
                 {
-                    query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
+                    query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
                 }
 
                 if (pParam.TipoColilla == "SAD" || pParam.TipoColilla == "SHI")
                 {
                     if (pParam.NumNomina > 0)
                     {
-                        query.Where(new TField("SA", "NumNomina"), OperadoresFiltros._igual_, new TValue(pParam.NumNomina));
+                        query.Where(new TField("SA", "NumNomina"), OperadoresFiltros.Igual, new TValue(pParam.NumNomina));
                     }
                 }
 
@@ -2197,7 +2197,7 @@ namespace WELVAVEX.Planillas
                 {
                     if (pParam.Anno > 0)
                     {
-                        query.Where(new TField("SA", "Ano"), OperadoresFiltros._igual_, new TValue(pParam.Anno2));
+                        query.Where(new TField("SA", "Ano"), OperadoresFiltros.Igual, new TValue(pParam.Anno2));
                     }
                 }
 
@@ -2207,12 +2207,12 @@ namespace WELVAVEX.Planillas
                     {
                         if (pParam.Anno > 0)
                         {
-                            query.Where(new TDatePart(new TField("SA", "Hasta"), PartOfDate.AAAA, ""), OperadoresFiltros._igual_, new TValue(pParam.Anno));
+                            query.Where(new TDatePart(new TField("SA", "Hasta"), PartOfDate.YYYY, ""), OperadoresFiltros.Igual, new TValue(pParam.Anno));
                         }
 
                         if (pParam.Mes > 0)
                         {
-                            query.Where(new TDatePart(new TField("SA", "Hasta"), PartOfDate.MM, ""), OperadoresFiltros._igual_, new TValue(pParam.Mes));
+                            query.Where(new TDatePart(new TField("SA", "Hasta"), PartOfDate.MM, ""), OperadoresFiltros.Igual, new TValue(pParam.Mes));
                         }
                     }
 
@@ -2220,23 +2220,23 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.TipoPlanilla > 0)
                 {
-                    query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TValue(pParam.TipoPlanilla));
+                    query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
 
 
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._no_es_nulo_, null);
-                query.Where(new TField("A", "Email"), OperadoresFiltros._no_es_nulo_, null);
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.No_Es_Nulo, null);
+                query.Where(new TField("A", "Email"), OperadoresFiltros.No_Es_Nulo, null);
 
-                query.WhereOR(new TField("A", "Email"), OperadoresFiltros._diferente_, new TValue(""));
-                query.WhereOR(new TField("a", "Email2"), OperadoresFiltros._diferente_, new TValue(""));
+                query.WhereOR(new TField("A", "Email"), OperadoresFiltros.Diferente, new TValue(""));
+                query.WhereOR(new TField("a", "Email2"), OperadoresFiltros.Diferente, new TValue(""));
 
 
-                query.OrdenBy("A", "Area", TipoOrden._Asc);
-                query.OrdenBy("A", "Depto", TipoOrden._Asc);
-                query.OrdenBy("A", "Seccion", TipoOrden._Asc);
-                query.OrdenBy("A", "Oficina", TipoOrden._Asc);
-                query.OrdenBy("", "NomCompleto2", TipoOrden._Asc);
-                query.OrdenBy("A", "Empleado", TipoOrden._Asc);
+                query.OrdenBy("A", "Area", TipoOrden.Ascendente);
+                query.OrdenBy("A", "Depto", TipoOrden.Ascendente);
+                query.OrdenBy("A", "Seccion", TipoOrden.Ascendente);
+                query.OrdenBy("A", "Oficina", TipoOrden.Ascendente);
+                query.OrdenBy("", "NomCompleto2", TipoOrden.Ascendente);
+                query.OrdenBy("A", "Empleado", TipoOrden.Ascendente);
 
 
                 if (query.Open())
@@ -2271,12 +2271,12 @@ namespace WELVAVEX.Planillas
 
             query.From(new TFrom("PL_Empleados", "A", true));
 
-            query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(cols.Empresa));
-            query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-            query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(cols.Area));
-            query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(cols.Depto));
-            query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(cols.Seccion));
-            query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(cols.Oficina));
+            query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+            query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+            query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(cols.Area));
+            query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(cols.Depto));
+            query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(cols.Seccion));
+            query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(cols.Oficina));
 
             if (query.Open())
             {
@@ -2303,10 +2303,10 @@ namespace WELVAVEX.Planillas
 
             query.From(new TFrom("PL_Empleados", "A", true));
 
-            query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(this.cols.Empresa));
-            query.Where(new TField("A", "Estado"), OperadoresFiltros._diferente_, new TValue("I"));
-            query.Where(new TField("A", "Email"), OperadoresFiltros._igual_, new TValue(this.cols.email));
-            query.Where(new TField("A", "Empleado"), OperadoresFiltros._diferente_, new TValue(this.cols.Empleado));
+            query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.cols.Empresa));
+            query.Where(new TField("A", "Estado"), OperadoresFiltros.Diferente, new TValue("I"));
+            query.Where(new TField("A", "Email"), OperadoresFiltros.Igual, new TValue(this.cols.email));
+            query.Where(new TField("A", "Empleado"), OperadoresFiltros.Diferente, new TValue(this.cols.Empleado));
 
             if (query.Open())
             {
@@ -2332,9 +2332,9 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure query = new TStoreProcedure(_Transaccion.Conexion);
                 query.ResultData = false;
                 query.SpName = "PL_SalEmpleado";
-                query.Param(new TValue(Empresa), TTipoParamSP.Entrada);
-                query.Param(new TValue(Empleado), TTipoParamSP.Entrada);
-                query.Param(new TValue(FechaHasta), TTipoParamSP.Entrada);
+                query.Param(new TValue(Empresa), TTipoParamSP.Input);
+                query.Param(new TValue(Empleado), TTipoParamSP.Input);
+                query.Param(new TValue(FechaHasta), TTipoParamSP.Input);
 
                 if (query.Execute())
                 {
@@ -2360,19 +2360,19 @@ namespace WELVAVEX.Planillas
             {
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 TJoin j;
-                j = new TJoin(TTipoJoin.InnerJoin, "PL_LibroSalarios", "B");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("B", "Empresa"));
-                j.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("B", "Empleado"));
+                j = new TJoin(TTipoJoin.Inner, "PL_LibroSalarios", "B");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
+                j.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("B", "Empleado"));
 
                 query.Selected(new TSum(new TIsNull(new TField("B", "Ingresos"), new TValue("0.0")), "Acumulado"));
 
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j);
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros._igual_mayor_que_, new TValue(((pAnoIni * 100) + 7)));
-                query.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros._menor_o_igual_que_, new TValue(((pAnoFin * 100) + 6)));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros.MayorOIgual, new TValue(((pAnoIni * 100) + 7)));
+                query.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros.MenorOIgual, new TValue(((pAnoFin * 100) + 6)));
 
                 if (query.Open())
                 {
@@ -2411,15 +2411,15 @@ namespace WELVAVEX.Planillas
                 TQuery query = new TQuery(_Transaccion.Conexion);
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.InnerJoin, "PL_TipoJornada", "B");
-                j.Where(new TField("A", "TipoJornada"), OperadoresFiltros._igual_, new TField("B", "Id"));
+                j = new TJoin(TTipoJoin.Inner, "PL_TipoJornada", "B");
+                j.Where(new TField("A", "TipoJornada"), OperadoresFiltros.Igual, new TField("B", "Id"));
 
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.LeftJoin, "PL_LibroSalarios", "C");
-                j2.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("C", "Empresa"));
-                j2.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("C", "Empleado"));
-                j2.Where(new TField("C", "Ano"), OperadoresFiltros._igual_, new TValue(anoant));
-                j2.Where(new TField("C", "Mes"), OperadoresFiltros._igual_, new TValue(mesant));
+                j2 = new TJoin(TTipoJoin.Left, "PL_LibroSalarios", "C");
+                j2.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
+                j2.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("C", "Empleado"));
+                j2.Where(new TField("C", "Ano"), OperadoresFiltros.Igual, new TValue(anoant));
+                j2.Where(new TField("C", "Mes"), OperadoresFiltros.Igual, new TValue(mesant));
 
                 query.Selected(new TField("A", "Empresa"));
                 query.Selected(new TField("A", "Empleado"));
@@ -2432,11 +2432,11 @@ namespace WELVAVEX.Planillas
                 query.From(new TFrom("PL_Empleados", "A", true));
                 query.From(j2);
                 query.From(j);
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros._igual_, new TValue(pTipoPlanilla));
-                query.OrdenBy(new TField("A", "Empleado"), TipoOrden._Asc);
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pTipoPlanilla));
+                query.OrdenBy(new TField("A", "Empleado"), TipoOrden.Ascendente);
 
                 if (query.Open())
                 {
@@ -2473,12 +2473,12 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("PL_Empleados", "A", true));
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Empresa));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(Area));
-                query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(Depto));
-                query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(Seccion));
-                query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(Oficina));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Area));
+                query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Depto));
+                query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Seccion));
+                query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Oficina));
 
                 if (query.Open())
                 {
@@ -2510,9 +2510,9 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("PL_Empleados", "A", true));
 
-                query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Empresa));
-                query.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue("A"));
-                query.Where(new TField("A", "ReportarA"), OperadoresFiltros._igual_, new TValue(Empleado));
+                query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Empresa));
+                query.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue("A"));
+                query.Where(new TField("A", "ReportarA"), OperadoresFiltros.Igual, new TValue(Empleado));
 
                 if (query.Open())
                 {
@@ -2581,43 +2581,43 @@ namespace WELVAVEX.Planillas
                 List<TRegEmpleado> list = new List<TRegEmpleado>();
 
                 TJoin j1;
-                j1 = new TJoin(TTipoJoin.InnerJoin, "PL_Puestos", "B");
-                j1.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("A", "Puesto"));
+                j1 = new TJoin(TTipoJoin.Inner, "PL_Puestos", "B");
+                j1.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("A", "Puesto"));
                 TJoin j2;
-                j2 = new TJoin(TTipoJoin.InnerJoin, "PL_TipoPlanilla", "C");
-                j2.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("A", "tipoplanilla"));
+                j2 = new TJoin(TTipoJoin.Inner, "PL_TipoPlanilla", "C");
+                j2.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j2.Where(new TField("C", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("A", "tipoplanilla"));
                 TJoin j3;
-                j3 = new TJoin(TTipoJoin.InnerJoin, "PL_Areas", "D");
-                j3.Where(new TField("D", "Id"), OperadoresFiltros._igual_, new TField("A", "Area"));
+                j3 = new TJoin(TTipoJoin.Inner, "PL_Areas", "D");
+                j3.Where(new TField("D", "Id"), OperadoresFiltros.Igual, new TField("A", "Area"));
                 TJoin j4;
-                j4 = new TJoin(TTipoJoin.InnerJoin, "PL_Departamentos", "E");
-                j4.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j4.Where(new TField("E", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j4.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("A", "Depto"));
+                j4 = new TJoin(TTipoJoin.Inner, "PL_Departamentos", "E");
+                j4.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j4.Where(new TField("E", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j4.Where(new TField("E", "Id"), OperadoresFiltros.Igual, new TField("A", "Depto"));
                 TJoin j5;
-                j5 = new TJoin(TTipoJoin.InnerJoin, "PL_Secciones", "F");
-                j5.Where(new TField("F", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j5.Where(new TField("F", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j5.Where(new TField("F", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j5.Where(new TField("F", "Id"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
+                j5 = new TJoin(TTipoJoin.Inner, "PL_Secciones", "F");
+                j5.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j5.Where(new TField("F", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j5.Where(new TField("F", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j5.Where(new TField("F", "Id"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
                 TJoin j6;
-                j6 = new TJoin(TTipoJoin.InnerJoin, "PL_Oficinas", "G");
-                j6.Where(new TField("G", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                j6.Where(new TField("G", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                j6.Where(new TField("G", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                j6.Where(new TField("G", "Seccion"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
-                j6.Where(new TField("G", "Id"), OperadoresFiltros._igual_, new TField("A", "Oficina"));
+                j6 = new TJoin(TTipoJoin.Inner, "PL_Oficinas", "G");
+                j6.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                j6.Where(new TField("G", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                j6.Where(new TField("G", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                j6.Where(new TField("G", "Seccion"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
+                j6.Where(new TField("G", "Id"), OperadoresFiltros.Igual, new TField("A", "Oficina"));
 
                 TJoin j;
-                j = new TJoin(TTipoJoin.LeftJoin, "PL_FotoEmpleado", "H");
-                j.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("H", "Empresa"));
-                j.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("H", "Empleado"));
+                j = new TJoin(TTipoJoin.Left, "PL_FotoEmpleado", "H");
+                j.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("H", "Empresa"));
+                j.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("H", "Empleado"));
 
                 TJoin j2m;
-                j2m = new TJoin(TTipoJoin.LeftJoin, "RH_FotoEmpleado", "I");
-                j2m.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TField("I", "Empresa"));
-                j2m.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TField("I", "Empleado"));
+                j2m = new TJoin(TTipoJoin.Left, "RH_FotoEmpleado", "I");
+                j2m.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                j2m.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TField("I", "Empleado"));
 
                 TQuery query = new TQuery(_Transaccion.Conexion);
                 query.Selected(new TField("A", "Empresa"));
@@ -2647,62 +2647,62 @@ namespace WELVAVEX.Planillas
 
                 if (pParam.Empresa > 0)
                 {
-                    query.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    query.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
 
                 if (pParam.Id > 0)
                 {
-                    query.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Id));
+                    query.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
 
                 if (pParam.Tipo != null && pParam.Tipo.Trim() != "")
                 {
-                    query.Where(new TField("A", "estado"), OperadoresFiltros._igual_, new TValue(pParam.Tipo.Trim()));
+                    query.Where(new TField("A", "estado"), OperadoresFiltros.Igual, new TValue(pParam.Tipo.Trim()));
                 }
 
                 if (pParam.Cedula != null && pParam.Cedula != "")
                 {
-                    query.Where(new TField("A", "Cedula"), OperadoresFiltros._igual_, new TValue(pParam.Cedula));
+                    query.Where(new TField("A", "Cedula"), OperadoresFiltros.Igual, new TValue(pParam.Cedula));
                 }
 
                 if (pParam.Nombre != null && pParam.Nombre != "")
                 {
-                    query.Where(new TField("A", "Nombre"), OperadoresFiltros._igual_, new TValue(pParam.Nombre));
+                    query.Where(new TField("A", "Nombre"), OperadoresFiltros.Igual, new TValue(pParam.Nombre));
                 }
 
                 if (pParam.Apellido1 != null && pParam.Apellido1 != "")
                 {
-                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros._igual_, new TValue(pParam.Apellido1));
+                    query.Where(new TField("A", "Apellido1"), OperadoresFiltros.Igual, new TValue(pParam.Apellido1));
                 }
 
                 if (pParam.Area > 0)
                 {
-                    query.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    query.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
 
                 if (pParam.Depto > 0)
                 {
-                    query.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    query.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
 
                 if (pParam.Seccion > 0)
                 {
-                    query.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    query.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
 
                 if (pParam.Oficina > 0)
                 {
-                    query.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    query.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
 
                 if (pParam.Categoria > 0)
                 {
-                    query.Where(new TField("A", "Categoria"), OperadoresFiltros._igual_, new TValue(pParam.Categoria));
+                    query.Where(new TField("A", "Categoria"), OperadoresFiltros.Igual, new TValue(pParam.Categoria));
                 }
 
                 if (pParam.Puesto > 0)
                 {
-                    query.Where(new TField("A", "Puesto"), OperadoresFiltros._igual_, new TValue(pParam.Puesto));
+                    query.Where(new TField("A", "Puesto"), OperadoresFiltros.Igual, new TValue(pParam.Puesto));
                 }
 
                 if (query.Open())
@@ -2876,8 +2876,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure query = new TStoreProcedure(_Transaccion.Conexion);
                 query.ResultData = true;
                 query.SpName = "PL_ConsecutivoWeb";
-                query.Param(new TValue(999999), TTipoParamSP.Entrada);
-                query.Param(new TValue("Empleado"), TTipoParamSP.Entrada);
+                query.Param(new TValue(999999), TTipoParamSP.Input);
+                query.Param(new TValue("Empleado"), TTipoParamSP.Input);
 
                 if (query.Execute())
                 {

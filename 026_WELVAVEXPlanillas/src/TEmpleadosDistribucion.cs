@@ -30,12 +30,12 @@ namespace WELVAVEX.Planillas
                 sql.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
                 // The row is identified by all six key columns, and only the share and audit
                 // columns change; moving a share to another unit requires a delete and an insert.
-                sql.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                sql.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                sql.Where(new TField("Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                sql.Where(new TField("Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                sql.Where(new TField("Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                sql.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                sql.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                sql.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 // An update that matches no rows can still succeed, so a true result does not
                 // prove that the row existed.
                 if (!sql.Execute())
@@ -60,16 +60,16 @@ namespace WELVAVEX.Planillas
                 bool vRet = true;
                 TDelete sql = new TDelete(this._Transaccion.Conexion);
                 sql.Table = "PL_Empleados_Distribucion";
-                sql.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
                 // With pPorEmpleado set to true, every distribution row of this employee in this
                 // company is deleted, whatever the area, department, section or office in Cols.
                 if (!pPorEmpleado)
                 {
-                    sql.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                    sql.Where(new TField("Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                    sql.Where(new TField("Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                    sql.Where(new TField("Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                    sql.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                    sql.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                    sql.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                    sql.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 }                
                 if (!sql.Execute())
                 {
@@ -107,12 +107,12 @@ namespace WELVAVEX.Planillas
                 sql.Selected(new TValue("", "SeccionD"));
                 sql.Selected(new TValue("", "OficinaD"));
                 sql.From(new TFrom("PL_Empleados_Distribucion", "A"));
-                sql.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                sql.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                sql.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                sql.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                sql.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                sql.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                sql.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                sql.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 if (sql.Open())
                 {
                     if (sql.RowCount > 0)
@@ -205,31 +205,31 @@ namespace WELVAVEX.Planillas
                 // the table are returned.
                 if (pParam.Empresa > 0)
                 {
-                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.Area > 0)
                 {
-                    sql.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    sql.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                 }
                 if (pParam.Depto > 0)
                 {
-                    sql.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    sql.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                 }
                 if (pParam.Seccion > 0)
                 {
-                    sql.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    sql.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 }
                 if (pParam.Oficina > 0)
                 {
-                    sql.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    sql.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 }
                 if (pParam.Porcentaje > 0)
                 {
-                    sql.Where(new TField("A", "Porcentaje"), OperadoresFiltros._igual_, new TValue(pParam.Porcentaje));
+                    sql.Where(new TField("A", "Porcentaje"), OperadoresFiltros.Igual, new TValue(pParam.Porcentaje));
                 }                
                 if (sql.Open())
                 {
@@ -271,34 +271,34 @@ namespace WELVAVEX.Planillas
             try
             {
                 //Joins para acceder al cat. de Area
-                TJoin jArea = new TJoin(TTipoJoin.RigthJoin, "PL_Area_Empresa", "C");
-                jArea.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("C", "Area"));
+                TJoin jArea = new TJoin(TTipoJoin.Right, "PL_Area_Empresa", "C");
+                jArea.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("C", "Area"));
                 //Joins para acceder al cat. de Depto
-                TJoin jDepto = new TJoin(TTipoJoin.RigthJoin, "PL_Departamentos", "D");
-                jDepto.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("D", "Empresa"));
-                jDepto.Where(new TField("C", "Area"), OperadoresFiltros._igual_, new TField("D", "Area"));
+                TJoin jDepto = new TJoin(TTipoJoin.Right, "PL_Departamentos", "D");
+                jDepto.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("D", "Empresa"));
+                jDepto.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TField("D", "Area"));
                 //Joins para acceder al cat. de Seccion
-                TJoin jSeccion = new TJoin(TTipoJoin.RigthJoin, "PL_Secciones", "E");
-                jSeccion.Where(new TField("D", "Empresa"), OperadoresFiltros._igual_, new TField("E", "Empresa"));
-                jSeccion.Where(new TField("D", "Area"), OperadoresFiltros._igual_, new TField("E", "Area"));
-                jSeccion.Where(new TField("D", "Id"), OperadoresFiltros._igual_, new TField("E", "Depto"));
+                TJoin jSeccion = new TJoin(TTipoJoin.Right, "PL_Secciones", "E");
+                jSeccion.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                jSeccion.Where(new TField("D", "Area"), OperadoresFiltros.Igual, new TField("E", "Area"));
+                jSeccion.Where(new TField("D", "Id"), OperadoresFiltros.Igual, new TField("E", "Depto"));
                 //Joins para acceder al cat. de Oficina
-                TJoin jOficina = new TJoin(TTipoJoin.RigthJoin, "PL_Oficinas", "F");
-                jOficina.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TField("F", "Empresa"));
-                jOficina.Where(new TField("E", "Area"), OperadoresFiltros._igual_, new TField("F", "Area"));
-                jOficina.Where(new TField("E", "Depto"), OperadoresFiltros._igual_, new TField("F", "Depto"));
-                jOficina.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("F", "Seccion"));
+                TJoin jOficina = new TJoin(TTipoJoin.Right, "PL_Oficinas", "F");
+                jOficina.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("F", "Empresa"));
+                jOficina.Where(new TField("E", "Area"), OperadoresFiltros.Igual, new TField("F", "Area"));
+                jOficina.Where(new TField("E", "Depto"), OperadoresFiltros.Igual, new TField("F", "Depto"));
+                jOficina.Where(new TField("E", "Id"), OperadoresFiltros.Igual, new TField("F", "Seccion"));
                 //Joins Distribucion
-                TJoin jDist = new TJoin(TTipoJoin.LeftJoin, "PL_Empleados_Distribucion", "A");
-                jDist.Where(new TField("F", "Empresa"), OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                jDist.Where(new TField("F", "Area"), OperadoresFiltros._igual_, new TField("A", "Area"));
-                jDist.Where(new TField("F", "Depto"), OperadoresFiltros._igual_, new TField("A", "Depto"));
-                jDist.Where(new TField("F", "Seccion"), OperadoresFiltros._igual_, new TField("A", "Seccion"));
-                jDist.Where(new TField("F", "id"), OperadoresFiltros._igual_, new TField("A", "Oficina"));
+                TJoin jDist = new TJoin(TTipoJoin.Left, "PL_Empleados_Distribucion", "A");
+                jDist.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                jDist.Where(new TField("F", "Area"), OperadoresFiltros.Igual, new TField("A", "Area"));
+                jDist.Where(new TField("F", "Depto"), OperadoresFiltros.Igual, new TField("A", "Depto"));
+                jDist.Where(new TField("F", "Seccion"), OperadoresFiltros.Igual, new TField("A", "Seccion"));
+                jDist.Where(new TField("F", "id"), OperadoresFiltros.Igual, new TField("A", "Oficina"));
                 // Only distribution rows for the requested employee attach; every other office
                 // still appears, with nulls from this left join that the ISNULL columns further
                 // down turn into defaults.
-                jDist.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                jDist.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 TQuery sql = new TQuery(this._Transaccion.Conexion);                
                 sql.Selected(new TField("C", "Empresa"));
                 // The employee is echoed as a constant, so every row, including offices with no
@@ -324,7 +324,7 @@ namespace WELVAVEX.Planillas
                 sql.From(jArea); sql.From(jDepto); sql.From(jSeccion); sql.From(jOficina); sql.From(jDist);
                 // Filtering on C.Empresa rather than A.Empresa keeps unassigned offices in the
                 // result; a filter on A would drop every row the left join filled with nulls.
-                sql.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));                
+                sql.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));                
                 if (sql.Open())
                 {
                     if (sql.RowCount > 0)

@@ -58,12 +58,12 @@ namespace WELVAVEX.Planillas
 
                 //---------------------------------------------------
 
-                sql.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                sql.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                sql.Where(new TField("Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                sql.Where(new TField("Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                sql.Where(new TField("Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                sql.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                sql.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                sql.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
                 // A failed execute is logged and copied into MsgError, and the method returns
                 // false; the same holds for an exception.
@@ -104,14 +104,14 @@ namespace WELVAVEX.Planillas
                 sql.Table = "PL_Empleados_Ubicacion";
 
                 //---------------------------------------------------
-                sql.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
+                sql.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
                 if (!pPorEmpleado)
                 {
-                    sql.Where(new TField("Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                    sql.Where(new TField("Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                    sql.Where(new TField("Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                    sql.Where(new TField("Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                    sql.Where(new TField("Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                    sql.Where(new TField("Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                    sql.Where(new TField("Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                    sql.Where(new TField("Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
                 }
 
                 if (!sql.Execute())
@@ -163,12 +163,12 @@ namespace WELVAVEX.Planillas
                 sql.Selected(new TValue(1, "Disponible"));
 
                 sql.From(new TFrom("PL_Empleados_Ubicacion", "A", true));
-                sql.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                sql.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                sql.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(Cols.Area));
-                sql.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(Cols.Depto));
-                sql.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(Cols.Seccion));
-                sql.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(Cols.Oficina));
+                sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                sql.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(Cols.Area));
+                sql.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(Cols.Depto));
+                sql.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(Cols.Seccion));
+                sql.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(Cols.Oficina));
 
                 if (sql.Open())
                 {
@@ -278,37 +278,37 @@ namespace WELVAVEX.Planillas
                 // filter with all values at zero lists every placement of every company.
                 if (pParam.Empresa > 0)
                 {
-                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                    sql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                   
 
                 }
                 if (pParam.Empleado > 0)
                 {
-                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                    sql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                    
 
                 }
                 if (pParam.Area > 0)
                 {
-                    sql.Where(new TField("A", "Area"), OperadoresFiltros._igual_, new TValue(pParam.Area));
+                    sql.Where(new TField("A", "Area"), OperadoresFiltros.Igual, new TValue(pParam.Area));
                   
 
                 }
                 if (pParam.Depto > 0)
                 {
-                    sql.Where(new TField("A", "Depto"), OperadoresFiltros._igual_, new TValue(pParam.Depto));
+                    sql.Where(new TField("A", "Depto"), OperadoresFiltros.Igual, new TValue(pParam.Depto));
                
 
                 }
                 if (pParam.Seccion > 0)
                 {
-                    sql.Where(new TField("A", "Seccion"), OperadoresFiltros._igual_, new TValue(pParam.Seccion));
+                    sql.Where(new TField("A", "Seccion"), OperadoresFiltros.Igual, new TValue(pParam.Seccion));
                 
 
                 }
                 if (pParam.Oficina > 0)
                 {
-                    sql.Where(new TField("A", "Oficina"), OperadoresFiltros._igual_, new TValue(pParam.Oficina));
+                    sql.Where(new TField("A", "Oficina"), OperadoresFiltros.Igual, new TValue(pParam.Oficina));
                 
 
                 }
@@ -359,23 +359,23 @@ namespace WELVAVEX.Planillas
             try
             {
                 TJoin Area = new TJoin(TTipoJoin.Left, "PL_Area_Empresa", "C");
-                Area.Where(new TField("B", "Id"), OperadoresFiltros._igual_, new TField("C", "Area"));
+                Area.Where(new TField("B", "Id"), OperadoresFiltros.Igual, new TField("C", "Area"));
 
                 TJoin Depto = new TJoin(TTipoJoin.Left, "PL_Departamentos", "D");
-                Depto.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TField("D", "Empresa"));
-                Depto.Where(new TField("C", "Area"), OperadoresFiltros._igual_, new TField("D", "Area"));
+                Depto.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TField("D", "Empresa"));
+                Depto.Where(new TField("C", "Area"), OperadoresFiltros.Igual, new TField("D", "Area"));
 
                 TJoin Seccion = new TJoin(TTipoJoin.Left, "PL_Secciones", "E");
-                Seccion.Where(new TField("D", "Empresa"), OperadoresFiltros._igual_, new TField("E", "Empresa"));
-                Seccion.Where(new TField("D", "Area"), OperadoresFiltros._igual_, new TField("E", "Area"));
-                Seccion.Where(new TField("D", "Id"), OperadoresFiltros._igual_, new TField("E", "Depto"));
+                Seccion.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
+                Seccion.Where(new TField("D", "Area"), OperadoresFiltros.Igual, new TField("E", "Area"));
+                Seccion.Where(new TField("D", "Id"), OperadoresFiltros.Igual, new TField("E", "Depto"));
 
 
                 TJoin Oficina = new TJoin(TTipoJoin.Left, "PL_Oficinas", "F");
-                Oficina.Where(new TField("E", "Empresa"), OperadoresFiltros._igual_, new TField("F", "Empresa"));
-                Oficina.Where(new TField("E", "Area"), OperadoresFiltros._igual_, new TField("F", "Area"));
-                Oficina.Where(new TField("E", "Depto"), OperadoresFiltros._igual_, new TField("F", "Depto"));
-                Oficina.Where(new TField("E", "Id"), OperadoresFiltros._igual_, new TField("F", "Seccion"));
+                Oficina.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("F", "Empresa"));
+                Oficina.Where(new TField("E", "Area"), OperadoresFiltros.Igual, new TField("F", "Area"));
+                Oficina.Where(new TField("E", "Depto"), OperadoresFiltros.Igual, new TField("F", "Depto"));
+                Oficina.Where(new TField("E", "Id"), OperadoresFiltros.Igual, new TField("F", "Seccion"));
 
 
                 // This LEFT join comes last after the other LEFT joins and carries
@@ -383,12 +383,12 @@ namespace WELVAVEX.Planillas
                 // the selected audit columns is what lets offices without a placement still
                 // appear.
                 TJoin Ubicacion = new TJoin(TTipoJoin.Left, "PL_Empleados_Ubicacion", "A");
-                Ubicacion.Where(new TField("F", "Empresa"),OperadoresFiltros._igual_, new TField("A", "Empresa"));
-                Ubicacion.Where(new TField("F", "Area"),OperadoresFiltros._igual_, new TField("A", "Area"));
-                Ubicacion.Where(new TField("F", "Depto"),OperadoresFiltros._igual_, new TField("A", "Depto"));
-                Ubicacion.Where(new TField("F", "Seccion"),OperadoresFiltros._igual_, new TField("A", "Seccion"));
-                Ubicacion.Where(new TField("F", "id"),OperadoresFiltros._igual_, new TField("A", "Oficina"));
-                Ubicacion.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pParam.Empleado));
+                Ubicacion.Where(new TField("F", "Empresa"),OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Ubicacion.Where(new TField("F", "Area"),OperadoresFiltros.Igual, new TField("A", "Area"));
+                Ubicacion.Where(new TField("F", "Depto"),OperadoresFiltros.Igual, new TField("A", "Depto"));
+                Ubicacion.Where(new TField("F", "Seccion"),OperadoresFiltros.Igual, new TField("A", "Seccion"));
+                Ubicacion.Where(new TField("F", "id"),OperadoresFiltros.Igual, new TField("A", "Oficina"));
+                Ubicacion.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
 
                 // The CASE reads the joined placement's Area with nulls turned into 0: an office
                 // with no placement for this employee gets 0 and becomes Disponible = 0 (false);
@@ -432,7 +432,7 @@ namespace WELVAVEX.Planillas
 
                 // The company filter is applied to C, the area-company link, which limits the
                 // areas to those tied to the given company.
-                sql.Where(new TField("C", "Empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa));
+                sql.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
 
 
                 //----------------------------------------------------------------------------------

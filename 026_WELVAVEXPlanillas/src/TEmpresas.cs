@@ -444,7 +444,7 @@ namespace WELVAVEX.Planillas
             // covers twelve calendar months including the start month. A start in month 1 ends in
             // month 12 of the same year; a start in month 7 ends in month 6 of the next year. The
             // day of the month is carried over by the database's date-add rules.
-            Query.Selected(new TDateADD(new TField("A", "InicioPeriodo"), new TValue(11), PartOfDate.Month, "FinPeriodo"));
+            Query.Selected(new TDateADD(new TField("A", "InicioPeriodo"), new TValue(11), PartOfDate.MM, "FinPeriodo"));
             Query.From(new TFrom("Empresas", "A", true));
             // Numeric filters are applied only for values greater than zero. Zero and negative
             // values mean "don't filter", so a search for a column that actually holds 0 is not
@@ -1045,7 +1045,7 @@ namespace WELVAVEX.Planillas
             Query.Selected(new TField("A", "Nombre_Comercial"));
             // Same FinPeriodo rule as in `Listar`: `InicioPeriodo` plus 11 months, read back into
             // `Registro.FinPeriodo`.
-            Query.Selected(new TDateADD(new TField("A", "InicioPeriodo"), new TValue(11), PartOfDate.Month, "FinPeriodo"));
+            Query.Selected(new TDateADD(new TField("A", "InicioPeriodo"), new TValue(11), PartOfDate.MM, "FinPeriodo"));
             Query.From(new TFrom("Empresas", "A", true));
             // ID is the key, so at most one row is expected; only the first row is mapped.
             Query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(pEmpresas));

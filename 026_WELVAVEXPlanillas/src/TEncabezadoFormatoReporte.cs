@@ -273,8 +273,8 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure sql = new TStoreProcedure(_Transaccion.Conexion);
                 sql.ResultData = true;
                 sql.SpName = "PL_ConsecutivoWeb";
-                sql.Param(new TValue(Cols.Empresa), TTipoParamSP.In);
-                sql.Param(new TValue("FORMATO"), TTipoParamSP.In);
+                sql.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
+                sql.Param(new TValue("FORMATO"), TTipoParamSP.Input);
                 if (sql.Execute())
                 {
                     sql.Data.TableName = "Consecutivo";

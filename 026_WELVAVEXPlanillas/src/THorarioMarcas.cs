@@ -321,7 +321,7 @@ namespace WELVAVEX.Planillas
 
                 
                 if (pDepto > 0)
-                    Sentencia.Where(new TField("A", "Departamento"), OperadoresFiltros.Contiene, new TConjunto(pDepto2 + pDepto.ToString()));
+                    Sentencia.Where(new TField("A", "Departamento"), OperadoresFiltros.Parecido, new TConjunto(pDepto2 + pDepto.ToString()));
 
                 if (Sentencia.Open())
                 {

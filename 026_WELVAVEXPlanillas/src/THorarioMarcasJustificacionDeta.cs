@@ -44,7 +44,7 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom( "PLMarca_Horario_Encabezado", "A", true));
 
-                query.Where((new TField("A", "TipoJornada")), OperadoresFiltros.opIgual, (new TValue(Cols.Empresa)));
+                query.Where((new TField("A", "TipoJornada")), OperadoresFiltros.Igual, (new TValue(Cols.Empresa)));
 
                 // An empty result is reported separately from a failed query, but both return
                 // false, so callers cannot tell them apart by the return value alone.
@@ -216,10 +216,10 @@ namespace WELVAVEX.Planillas
                         // Empresa, Empleado, JustificacionID and JustificacionDetalleID together
                         // address exactly one detail line. Dropping any one of them would update
                         // every line that shares the others.
-                        q_Update.Where((new TField("Empresa")), OperadoresFiltros.opIgual, (new TValue(item.Empresa)));
-                        q_Update.Where((new TField("Empleado")), OperadoresFiltros.opIgual, (new TValue(item.Empleado)));
-                        q_Update.Where((new TField("JustificacionID")), OperadoresFiltros.opIgual, (new TValue(item.JustificacionID)));
-                        q_Update.Where((new TField("JustificacionDetalleID")), OperadoresFiltros.opIgual, (new TValue(item.JustificacionDetalleID)));
+                        q_Update.Where((new TField("Empresa")), OperadoresFiltros.Igual, (new TValue(item.Empresa)));
+                        q_Update.Where((new TField("Empleado")), OperadoresFiltros.Igual, (new TValue(item.Empleado)));
+                        q_Update.Where((new TField("JustificacionID")), OperadoresFiltros.Igual, (new TValue(item.JustificacionID)));
+                        q_Update.Where((new TField("JustificacionDetalleID")), OperadoresFiltros.Igual, (new TValue(item.JustificacionDetalleID)));
 
                         if (!q_Update.Execute())
                         {
@@ -335,10 +335,10 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("PLMarca_Justificacion_Horario_Detalle", "A", true));
 
-                query.Where((new TField("Empresa")), OperadoresFiltros.opIgual, (new TValue(item.Empresa)));
-                query.Where((new TField("Empleado")), OperadoresFiltros.opIgual, (new TValue(item.Empleado)));
-                query.Where((new TField("JustificacionID")), OperadoresFiltros.opIgual, (new TValue(item.JustificacionID)));
-                query.Where((new TField("JustificacionDetalleID")), OperadoresFiltros.opIgual, (new TValue(item.JustificacionDetalleID)));
+                query.Where((new TField("Empresa")), OperadoresFiltros.Igual, (new TValue(item.Empresa)));
+                query.Where((new TField("Empleado")), OperadoresFiltros.Igual, (new TValue(item.Empleado)));
+                query.Where((new TField("JustificacionID")), OperadoresFiltros.Igual, (new TValue(item.JustificacionID)));
+                query.Where((new TField("JustificacionDetalleID")), OperadoresFiltros.Igual, (new TValue(item.JustificacionDetalleID)));
 
                 if (query.Open())
                 {

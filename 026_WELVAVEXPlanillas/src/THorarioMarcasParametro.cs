@@ -44,7 +44,7 @@ namespace WELVAVEX.Planillas
                 var query = new TDelete(_Transaccion.Conexion);
 
                 query.Table = "PLMarca_Parametro";
-                query.Where((new TField("Empresa")), OperadoresFiltros.opIgual, (new TValue(pEmpresa)));
+                query.Where((new TField("Empresa")), OperadoresFiltros.Igual, (new TValue(pEmpresa)));
 
                 if (!query.Execute())
                 {
@@ -85,7 +85,7 @@ namespace WELVAVEX.Planillas
 
                 query.From(new TFrom("PLMarca_Parametro", "A", true));
 
-                query.Where((new TField("A", "Empresa")), OperadoresFiltros.opIgual, (new TValue(pEmpresa)));
+                query.Where((new TField("A", "Empresa")), OperadoresFiltros.Igual, (new TValue(pEmpresa)));
 
                 if (query.Open())
                 {

@@ -129,12 +129,12 @@ namespace WELVAVEX.Planillas
                 vQuery.Selected(new TSum(new TIsNull(new TField("Gestion_DiasSolicitado"), new TValue("0.0")), "Total"));
 
                 vQuery.From(new TFrom("RH_Autogestion", true));
-                vQuery.Where(new TField("Empresa"), OperadoresFiltros.opIgual, new TValue(pEmpresa));
-                vQuery.Where(new TField("Empleado"), OperadoresFiltros.opIgual, new TValue(pEmpleado));
-                vQuery.Where(new TField("Gestion_Tipo"), OperadoresFiltros.opIgual, new TValue("VA"));
+                vQuery.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                vQuery.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                vQuery.Where(new TField("Gestion_Tipo"), OperadoresFiltros.Igual, new TValue("VA"));
                 // The state codes are passed as a literal list that goes straight into the IN
                 // clause.
-                vQuery.Where(new TField("Gestion_Estado"), OperadoresFiltros.opIn, new TConjunto("'FI','RE','EL'"));
+                vQuery.Where(new TField("Gestion_Estado"), OperadoresFiltros.En, new TConjunto("'FI','RE','EL'"));
 
                 if (vQuery.Open())
                 {
@@ -163,38 +163,38 @@ namespace WELVAVEX.Planillas
                 // Left joins keep the employee when the area, department, section, office, job,
                 // category, photo, payroll type or clinical row is missing. The matching text
                 // columns then come back null.
-                TJoin vJoinArea = new TJoin(TTipoJoin.ttLeft_Join, "pl_Areas", "A");
-                vJoinArea.Where(new TField("A", "id"), OperadoresFiltros.opIgual, new TField("I", "Area"));
+                TJoin vJoinArea = new TJoin(TTipoJoin.Left, "pl_Areas", "A");
+                vJoinArea.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "Area"));
 
-                TJoin vJoinDepto = new TJoin(TTipoJoin.ttLeft_Join, "pl_departamentos", "D");
-                vJoinDepto.Where(new TField("D", "empresa"), OperadoresFiltros.opIgual, new TField("I", "empresa"));
-                vJoinDepto.Where(new TField("D", "id"), OperadoresFiltros.opIgual, new TField("I", "Depto"));
+                TJoin vJoinDepto = new TJoin(TTipoJoin.Left, "pl_departamentos", "D");
+                vJoinDepto.Where(new TField("D", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                vJoinDepto.Where(new TField("D", "id"), OperadoresFiltros.Igual, new TField("I", "Depto"));
 
-                TJoin vJoinSeccion = new TJoin(TTipoJoin.ttLeft_Join, "pl_secciones", "S");
-                vJoinSeccion.Where(new TField("S", "empresa"), OperadoresFiltros.opIgual, new TField("I", "empresa"));
-                vJoinSeccion.Where(new TField("S", "id"), OperadoresFiltros.opIgual, new TField("I", "Seccion"));
+                TJoin vJoinSeccion = new TJoin(TTipoJoin.Left, "pl_secciones", "S");
+                vJoinSeccion.Where(new TField("S", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                vJoinSeccion.Where(new TField("S", "id"), OperadoresFiltros.Igual, new TField("I", "Seccion"));
 
-                TJoin vJoinOficina = new TJoin(TTipoJoin.ttLeft_Join, "pl_oficinas", "O");
-                vJoinOficina.Where(new TField("O", "empresa"), OperadoresFiltros.opIgual, new TField("I", "empresa"));
-                vJoinOficina.Where(new TField("O", "id"), OperadoresFiltros.opIgual, new TField("I", "oficina"));
+                TJoin vJoinOficina = new TJoin(TTipoJoin.Left, "pl_oficinas", "O");
+                vJoinOficina.Where(new TField("O", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                vJoinOficina.Where(new TField("O", "id"), OperadoresFiltros.Igual, new TField("I", "oficina"));
 
-                TJoin vJoinPuesto = new TJoin(TTipoJoin.ttLeft_Join, "pl_puestos", "P");
-                vJoinPuesto.Where(new TField("P", "id"), OperadoresFiltros.opIgual, new TField("I", "puesto"));
+                TJoin vJoinPuesto = new TJoin(TTipoJoin.Left, "pl_puestos", "P");
+                vJoinPuesto.Where(new TField("P", "id"), OperadoresFiltros.Igual, new TField("I", "puesto"));
 
-                TJoin vJoinCategoria = new TJoin(TTipoJoin.ttLeft_Join, "pl_categoria", "C");
-                vJoinCategoria.Where(new TField("C", "id"), OperadoresFiltros.opIgual, new TField("I", "categoria"));
+                TJoin vJoinCategoria = new TJoin(TTipoJoin.Left, "pl_categoria", "C");
+                vJoinCategoria.Where(new TField("C", "id"), OperadoresFiltros.Igual, new TField("I", "categoria"));
 
-                TJoin vJoinFoto = new TJoin(TTipoJoin.ttLeft_Join, "PL_FotoEmpleado", "F");
-                vJoinFoto.Where(new TField("F", "empresa"), OperadoresFiltros.opIgual, new TField("I", "empresa"));
-                vJoinFoto.Where(new TField("F", "empleado"), OperadoresFiltros.opIgual, new TField("I", "empleado"));
+                TJoin vJoinFoto = new TJoin(TTipoJoin.Left, "PL_FotoEmpleado", "F");
+                vJoinFoto.Where(new TField("F", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                vJoinFoto.Where(new TField("F", "empleado"), OperadoresFiltros.Igual, new TField("I", "empleado"));
 
-                TJoin vJoinTPlanilla = new TJoin(TTipoJoin.ttLeft_Join, "PL_TipoPlanilla", "T");
-                vJoinTPlanilla.Where(new TField("T", "empresa"), OperadoresFiltros.opIgual, new TField("I", "empresa"));
-                vJoinTPlanilla.Where(new TField("T", "tipoplanilla"), OperadoresFiltros.opIgual, new TField("I", "TipoPlanilla"));
+                TJoin vJoinTPlanilla = new TJoin(TTipoJoin.Left, "PL_TipoPlanilla", "T");
+                vJoinTPlanilla.Where(new TField("T", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
+                vJoinTPlanilla.Where(new TField("T", "tipoplanilla"), OperadoresFiltros.Igual, new TField("I", "TipoPlanilla"));
 
-                TJoin vJoinDatosClinicos = new TJoin(TTipoJoin.ttLeft_Join, "PL_Empleados_Salud_Datos_Clinicos", "DC");
-                vJoinDatosClinicos.Where(new TField("DC", "Empresa"), OperadoresFiltros.opIgual, new TField("I", "Empresa"));
-                vJoinDatosClinicos.Where(new TField("DC", "Empleado"), OperadoresFiltros.opIgual, new TField("I", "Empleado"));
+                TJoin vJoinDatosClinicos = new TJoin(TTipoJoin.Left, "PL_Empleados_Salud_Datos_Clinicos", "DC");
+                vJoinDatosClinicos.Where(new TField("DC", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
+                vJoinDatosClinicos.Where(new TField("DC", "Empleado"), OperadoresFiltros.Igual, new TField("I", "Empleado"));
 
                 // Each CASE maps a stored code to display text. Codes not listed fall to the
                 // empty-string default.
@@ -242,7 +242,7 @@ namespace WELVAVEX.Planillas
                 vQuery.Selected(new TField("T", "descripcion", "TipoPlanilla"));
                 // Day count computed on the server. It is selected but not copied into cols;
                 // cols.Antiguedad comes from DarAntiguedad instead.
-                vQuery.Selected(new TDateDiff(new TField("I", "fec_ingreso"), new TGetDate(), PartOfDate.DatePart_Day, "Antiguedad"));
+                vQuery.Selected(new TDateDiff(new TField("I", "fec_ingreso"), new TGetDate(), PartOfDate.DD, "Antiguedad"));
                 vQuery.Selected(new TField("P", "Descripcion", "Puesto"));
                 vQuery.Selected(new TField("C", "Descripcion", "Categoria"));
                 vQuery.Selected(new TField("I", "SalarioBase"));
@@ -279,8 +279,8 @@ namespace WELVAVEX.Planillas
                 vQuery.From(vJoinFoto);
                 vQuery.From(vJoinDatosClinicos);
  
-                vQuery.Where(new TField("I", "empresa"), OperadoresFiltros.opIgual, new TValue(pEmpresa));
-                vQuery.Where(new TField("I", "empleado"), OperadoresFiltros.opIgual, new TValue(pEmpleado));
+                vQuery.Where(new TField("I", "empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                vQuery.Where(new TField("I", "empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
 
                 if (vQuery.Open())
                 {
@@ -391,10 +391,10 @@ namespace WELVAVEX.Planillas
 
                 vQuery.From(new TFrom("PL_Empleados_Salud_Contactos", "C", true));
 
-                vQuery.Where(new TField("C", "Empresa"), OperadoresFiltros.opIgual, new TValue(pEmpresa));
-                vQuery.Where(new TField("C", "Empleado"), OperadoresFiltros.opIgual, new TValue(pEmpleado));
+                vQuery.Where(new TField("C", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                vQuery.Where(new TField("C", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
 
-                vQuery.OrdenBy(new TField("C", "Contacto_Nombre"), TipoOrden.toAscendente);
+                vQuery.OrdenBy(new TField("C", "Contacto_Nombre"), TipoOrden.Ascendente);
 
                 if (vQuery.Open())
                 {
@@ -446,13 +446,13 @@ namespace WELVAVEX.Planillas
             {
                 // Inner joins drop documents that have no matching type or grade for the same
                 // company.
-                TJoin vJoinTipoDoc = new TJoin(TTipoJoin.ttInner_Join, "RH_Tipo_Documentos", "TD");
-                vJoinTipoDoc.Where(new TField("TD", "Empresa"), OperadoresFiltros.opIgual, new TField("DE", "Empresa"));
-                vJoinTipoDoc.Where(new TField("TD", "Id"), OperadoresFiltros.opIgual, new TField("DE", "TipoDocumento_id"));
+                TJoin vJoinTipoDoc = new TJoin(TTipoJoin.Inner, "RH_Tipo_Documentos", "TD");
+                vJoinTipoDoc.Where(new TField("TD", "Empresa"), OperadoresFiltros.Igual, new TField("DE", "Empresa"));
+                vJoinTipoDoc.Where(new TField("TD", "Id"), OperadoresFiltros.Igual, new TField("DE", "TipoDocumento_id"));
                 
-                TJoin vJoinGrados = new TJoin(TTipoJoin.ttInner_Join, "RH_Grados", "G");
-                vJoinGrados.Where(new TField("G", "Empresa"), OperadoresFiltros.opIgual, new TField("DE", "Empresa"));
-                vJoinGrados.Where(new TField("G", "Grado_Id"), OperadoresFiltros.opIgual, new TField("DE", "Documento_GradoId"));
+                TJoin vJoinGrados = new TJoin(TTipoJoin.Inner, "RH_Grados", "G");
+                vJoinGrados.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("DE", "Empresa"));
+                vJoinGrados.Where(new TField("G", "Grado_Id"), OperadoresFiltros.Igual, new TField("DE", "Documento_GradoId"));
 
                 
                 
@@ -470,13 +470,13 @@ namespace WELVAVEX.Planillas
                 vQuery.From(vJoinGrados);
                 
 
-                vQuery.Where(new TField("DE", "Empresa"), OperadoresFiltros.opIgual, new TValue(pEmpresa));
-                vQuery.Where(new TField("DE", "Empleado"), OperadoresFiltros.opIgual, new TValue(pEmpleado));
-                vQuery.Where(new TField("DE", "Documento_Estado"), OperadoresFiltros.opIgual, new TValue("A"));
+                vQuery.Where(new TField("DE", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                vQuery.Where(new TField("DE", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                vQuery.Where(new TField("DE", "Documento_Estado"), OperadoresFiltros.Igual, new TValue("A"));
                 // This filter on the joined grade table also hides documents whose grade is not
                 // flagged for self-service.
-                vQuery.Where(new TField("G", "Grado_MostrarAutogestion"), OperadoresFiltros.opIgual, new TValue(1));
-                vQuery.OrdenBy(new TField("DE", "Documento_Fecha_Obtencion"), TipoOrden.toAscendente);
+                vQuery.Where(new TField("G", "Grado_MostrarAutogestion"), OperadoresFiltros.Igual, new TValue(1));
+                vQuery.OrdenBy(new TField("DE", "Documento_Fecha_Obtencion"), TipoOrden.Ascendente);
 
                 if (vQuery.Open())
                 {
@@ -525,8 +525,8 @@ namespace WELVAVEX.Planillas
 
             try
             {
-                TJoin vJoinPuesto = new TJoin(TTipoJoin.ttLeft_Join, "pl_puestos", "P");
-                vJoinPuesto.Where(new TField("P", "id"), OperadoresFiltros.opIgual, new TField("E", "puesto"));
+                TJoin vJoinPuesto = new TJoin(TTipoJoin.Left, "pl_puestos", "P");
+                vJoinPuesto.Where(new TField("P", "id"), OperadoresFiltros.Igual, new TField("E", "puesto"));
 
                 TQuery vQuery = new TQuery(this._Transaccion.Conexion);
 
@@ -541,8 +541,8 @@ namespace WELVAVEX.Planillas
                 vQuery.From(new TFrom("pl_empleados", "E", true));
                 vQuery.From(vJoinPuesto);
 
-                vQuery.Where(new TField("E", "empresa"), OperadoresFiltros.opIgual, new TValue(cols.Empresa));
-                vQuery.Where(new TField("E", "empleado"), OperadoresFiltros.opIgual, new TValue(cols.ReportaA));
+                vQuery.Where(new TField("E", "empresa"), OperadoresFiltros.Igual, new TValue(cols.Empresa));
+                vQuery.Where(new TField("E", "empleado"), OperadoresFiltros.Igual, new TValue(cols.ReportaA));
 
                 if (vQuery.Open())
                 {

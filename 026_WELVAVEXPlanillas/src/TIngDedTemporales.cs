@@ -350,11 +350,11 @@ namespace WELVAVEX.Planillas
         {
             try
             {
-                WELVAVEX.AccesoDatos.TJoin JoinEmpleado = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Pl_Empleados", "E");
+                WELVAVEX.AccesoDatos.TJoin JoinEmpleado = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Pl_Empleados", "E");
                 JoinEmpleado.Where(new TField("IT", "Empresa"), OperadoresFiltros.Igual, new TField("E", "Empresa"));
                 JoinEmpleado.Where(new TField("IT", "Empleado"), OperadoresFiltros.Igual, new TField("E", "Empleado"));
 
-                WELVAVEX.AccesoDatos.TJoin JoinIngDed = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.InnerJoin, "Pl_Ingresos_deducciones", "I");
+                WELVAVEX.AccesoDatos.TJoin JoinIngDed = new WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Pl_Ingresos_deducciones", "I");
                 JoinIngDed.Where(new TField("IT", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
                 JoinIngDed.Where(new TField("IT", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("I", "ID"));
                 JoinIngDed.Where(new TField("IT", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));

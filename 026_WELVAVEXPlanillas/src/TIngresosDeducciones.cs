@@ -61,9 +61,9 @@ namespace WELVAVEX.Planillas
                 tUpdate.SetValue("Centro_Costo5", new TValue(this.Cols.Centro_Costo5));
                 // The row is found by the full key of company, Id and type. The key columns
                 // themselves are never changed by this update.
-                tUpdate.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
-                tUpdate.Where(new TField("Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
-                tUpdate.Where(new TField("Tipo"), OperadoresFiltros._Igual, new TValue(this.Cols.Tipo));
+                tUpdate.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                tUpdate.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id));
+                tUpdate.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(this.Cols.Tipo));
                 if (!tUpdate.Execute())
                 {
                     Metodos.Save_Msg(this, tUpdate.MSG_Error, "Modificar");
@@ -86,15 +86,15 @@ namespace WELVAVEX.Planillas
             {
                 bool result = true;
                 TUpdate tUpdate = new TUpdate(this._Transaccion.Conexion);
-                TExpOperation condicion = new TExpOperation(new TField("Saldo"), OperacionExp._Resta, new TValue(0));
+                TExpOperation condicion = new TExpOperation(new TField("Saldo"), OperacionExp.Resta, new TValue(0));
                 TCase tCase = new TCase(new TField("id"), new TValue(0));
-                tCase.AddWhen(new TField("id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id), new TValue(1));
+                tCase.AddWhen(new TField("id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id), new TValue(1));
                 tUpdate.Table = "PL_Ingresos_Deducciones";
                 // The filter is the company and the concept Id, so this sets the Excluido_CS value
                 // only on that concept of the company.
                 tUpdate.SetValue("Excluido_CS", new TValue(this.Cols.Excluido_CS));
-                tUpdate.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
-                tUpdate.Where(new TField("Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
+                tUpdate.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                tUpdate.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id));
                 if (!tUpdate.Execute())
                 {
                     Metodos.Save_Msg(this, tUpdate.MSG_Error, "Modificar_ExculidoCS");
@@ -120,9 +120,9 @@ namespace WELVAVEX.Planillas
                 dCommand.Table = "PL_Ingresos_Deducciones";
                 // Deletes the one concept that matches company, Id and type. If nothing matches,
                 // the result depends on what TDelete.Execute reports.
-                dCommand.Where(new TField("Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
-                dCommand.Where(new TField("Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
-                dCommand.Where(new TField("Tipo"), OperadoresFiltros._Igual, new TValue(this.Cols.Tipo));
+                dCommand.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                dCommand.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id));
+                dCommand.Where(new TField("Tipo"), OperadoresFiltros.Igual, new TValue(this.Cols.Tipo));
                 if (!dCommand.Execute())
                 {
                     Metodos.Save_Msg(this, dCommand.MSG_Error, "Eliminar");
@@ -174,9 +174,9 @@ namespace WELVAVEX.Planillas
                 tQuery.Selected(new TField("A", "Centro_Costo5"));
                 // pLock is passed as true to TFrom for this read.
                 tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pWith_Hint: true));
-                tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(this.Cols.Empresa));
-                tQuery.Where(new TField("A", "Id"), OperadoresFiltros._Igual, new TValue(this.Cols.Id));
-                tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros._Igual, new TValue(this.Cols.Tipo));
+                tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.Cols.Empresa));
+                tQuery.Where(new TField("A", "Id"), OperadoresFiltros.Igual, new TValue(this.Cols.Id));
+                tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(this.Cols.Tipo));
                 if (tQuery.Open())
                 {
                     if (tQuery.RowCount > 0)
@@ -299,10 +299,10 @@ namespace WELVAVEX.Planillas
                 // Each filter is added only when its value is set: company or Id above zero, type
                 // or class not null or empty. If none is set, every concept of every company is
                 // listed.
-                if (pParam.Empresa > 0) tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
-                if (pParam.Id > 0) tQuery.Where(new TField("A", "Id"), OperadoresFiltros._Igual, new TValue(pParam.Id));
-                if (pParam.Tipo != null && pParam.Tipo != "") tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros._Igual, new TValue(pParam.Tipo));
-                if (pParam.ClaseStr != null && pParam.ClaseStr != "") tQuery.Where(new TField("A", "Clase"), OperadoresFiltros._Igual, new TValue(pParam.ClaseStr));
+                if (pParam.Empresa > 0) tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
+                if (pParam.Id > 0) tQuery.Where(new TField("A", "Id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
+                if (pParam.Tipo != null && pParam.Tipo != "") tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.Tipo));
+                if (pParam.ClaseStr != null && pParam.ClaseStr != "") tQuery.Where(new TField("A", "Clase"), OperadoresFiltros.Igual, new TValue(pParam.ClaseStr));
                 if (tQuery.Open())
                 {
                     if (tQuery.RowCount > 0)
@@ -343,10 +343,10 @@ namespace WELVAVEX.Planillas
                 TQuery tQuery = new TQuery(base._Transaccion.Conexion);
                 // A left join keeps the concept rows even when PL_SalarioActual has no matching
                 // entry for them. It matches on company, concept Id and type.
-                TJoin joinSql = new TJoin(TTipoJoin._Left_Join, "PL_SalarioActual", "B");
-                joinSql.Where(new TField("B", "Empresa"), OperadoresFiltros._Igual, new TField("A", "Empresa"));
-                joinSql.Where(new TField("B", "IngresoDeduccion"), OperadoresFiltros._Igual, new TField("A", "Id"));
-                joinSql.Where(new TField("B", "Tipo"), OperadoresFiltros._Igual, new TField("A", "Tipo"));
+                TJoin joinSql = new TJoin(TTipoJoin.Left, "PL_SalarioActual", "B");
+                joinSql.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                joinSql.Where(new TField("B", "IngresoDeduccion"), OperadoresFiltros.Igual, new TField("A", "Id"));
+                joinSql.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("A", "Tipo"));
 
                 // The computed Monto column shows incomes as stored and deductions with the sign
                 // flipped. For example, a stored amount of 5000 on a concept of type "D" is
@@ -386,16 +386,16 @@ namespace WELVAVEX.Planillas
 
                 tQuery.From(new TFrom("PL_Ingresos_Deducciones", "A", pWith_Hint: true));
                 tQuery.From(joinSql);
-                if (pParam.Empresa > 0) tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros._Igual, new TValue(pParam.Empresa));
+                if (pParam.Empresa > 0) tQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 // These two filters apply to columns of the joined table. They are only added when
                 // TipoPlanilla or Empleado is above zero, so a zero value lists the amounts for
                 // every payroll type or every employee.
-                if (pParam.TipoPlanilla > 0) tQuery.Where(new TField("B", "TipoPlanilla"), OperadoresFiltros._Igual, new TValue(pParam.TipoPlanilla));
-                if (pParam.Empleado > 0) tQuery.Where(new TField("B", "Empleado"), OperadoresFiltros._Igual, new TValue(pParam.Empleado));
-                if (pParam.Tipo != null && pParam.Tipo != "") tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros._Igual, new TValue(pParam.Tipo));
+                if (pParam.TipoPlanilla > 0) tQuery.Where(new TField("B", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
+                if (pParam.Empleado > 0) tQuery.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
+                if (pParam.Tipo != null && pParam.Tipo != "") tQuery.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.Tipo));
                 // The descending order on Tipo puts every "I" concept before every "D" concept, so
                 // incomes are listed ahead of deductions.
-                tQuery.OrdenBy("A", "Tipo", TipoOrden.Desc);
+                tQuery.OrdenBy("A", "Tipo", TipoOrden.Descendente);
                 if (tQuery.Open())
                 {
                     if (tQuery.RowCount > 0)
@@ -496,10 +496,10 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure tStoreProcedure = new TStoreProcedure(base._Transaccion.Conexion);
                 tStoreProcedure.ResultData = true;
                 tStoreProcedure.SpName = "PL_ConsecutivoWeb";
-                tStoreProcedure.Param(new TValue(Cols.Empresa), TTipoParamSP.In);
+                tStoreProcedure.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
                 // The counter name passed to PL_ConsecutivoWeb picks which sequence to advance.
                 // The company is taken from Cols, so Cols.Empresa must be set before calling.
-                tStoreProcedure.Param(new TValue("IngreDedud"), TTipoParamSP.In);
+                tStoreProcedure.Param(new TValue("IngreDedud"), TTipoParamSP.Input);
                 if (tStoreProcedure.Execute())
                 {
                     // The result table gets its own name before it is added to _Data, so it can

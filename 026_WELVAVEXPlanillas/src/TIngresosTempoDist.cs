@@ -388,18 +388,18 @@ namespace WELVAVEX.Planillas
 				// These are right joins with the income table as the starting FROM, so unit rows
 				// with no matching distribution can still appear, carrying null distribution
 				// fields.
-				TJoin _JArea = new TJoin(TTipoJoin.Derecho, "PL_Areas", "A");
+				TJoin _JArea = new TJoin(TTipoJoin.Right, "PL_Areas", "A");
 				_JArea.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TField("IT", "Area"));
-				TJoin _JDept = new TJoin(TTipoJoin.Derecho, "PL_Departamentos", "D");
+				TJoin _JDept = new TJoin(TTipoJoin.Right, "PL_Departamentos", "D");
 				_JDept.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("IT", "Empresa"));
 				_JDept.Where(new TField("D", "Area"), OperadoresFiltros.Igual, new TField("IT", "Area"));
 				_JDept.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("IT", "Depto"));
-				TJoin _JSecc = new TJoin(TTipoJoin.Derecho, "PL_Secciones", "S");
+				TJoin _JSecc = new TJoin(TTipoJoin.Right, "PL_Secciones", "S");
 				_JSecc.Where(new TField("S", "Empresa"), OperadoresFiltros.Igual, new TField("IT", "Empresa"));
 				_JSecc.Where(new TField("S", "Area"), OperadoresFiltros.Igual, new TField("IT", "Area"));
 				_JSecc.Where(new TField("S", "Depto"), OperadoresFiltros.Igual, new TField("IT", "Depto"));
 				_JSecc.Where(new TField("S", "ID"), OperadoresFiltros.Igual, new TField("IT", "Seccion"));
-				TJoin _JOfic = new TJoin(TTipoJoin.Derecho, "PL_Oficinas", "O");
+				TJoin _JOfic = new TJoin(TTipoJoin.Right, "PL_Oficinas", "O");
 				_JOfic.Where(new TField("O", "Empresa"), OperadoresFiltros.Igual, new TField("IT", "Empresa"));
 				_JOfic.Where(new TField("O", "Area"), OperadoresFiltros.Igual, new TField("IT", "Area"));
 				_JOfic.Where(new TField("O", "Depto"), OperadoresFiltros.Igual, new TField("IT", "Depto"));

@@ -61,8 +61,8 @@ namespace WELVAVEX.Planillas
                 vSql.Where(new TField("L", "empresa"), OperadoresFiltros.Igual, new TValue(pempresa));
                 vSql.Where(new TField("L", "empleado"), OperadoresFiltros.Igual, new TValue(pempleado));
                 // Ordering by Ano then Mes, both descending, puts the latest period first.
-                vSql.OrdenBy("L", "Ano", TipoOrden.Desc);
-                vSql.OrdenBy("L", "Mes", TipoOrden.Desc);
+                vSql.OrdenBy("L", "Ano", TipoOrden.Descendente);
+                vSql.OrdenBy("L", "Mes", TipoOrden.Descendente);
 
                 if (vSql.Open())
                 {
@@ -540,24 +540,24 @@ namespace WELVAVEX.Planillas
 
                 // The sort key is Ano * 100 + Mes. For example, year Y and month 7 gives Y*100 +
                 // 7, so month 12 of one year sorts just below month 1 of the next year.
-                TExpOperation anxxxx = new TExpOperation(new TField("A", "Ano"), OperacionExp.Multiplicacion, new TValue(100));
+                TExpOperation anxxxx = new TExpOperation(new TField("A", "Ano"), OperacionExp.Mult, new TValue(100));
                 TExpOperation aAxxxxMM = new TExpOperation(anxxxx, OperacionExp.Suma, new TField("A", "Mes"));
                 
                 // Periodo shows the month name and the year joined by " - ". A Mes outside 1 to 12
                 // matches no WHEN, so the CASE yields NULL.
                 TCase cPeriodo = new TCase(new TField("A", "Mes"), "Periodo");
-                cPeriodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
+                cPeriodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
 
                 TQuery vSql = new TQuery(this._Transaccion.Conexion);
                 vSql.Selected(new TField("A", "Empresa"));
@@ -601,8 +601,8 @@ namespace WELVAVEX.Planillas
                 vSql.From(vJoin);
                 vSql.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(this.cols.Empresa));
                 vSql.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(this.cols.Empleado));
-                vSql.Where(new TField("A", "Ano"), OperadoresFiltros.Distinto);
-                vSql.Where(new TField("A", "Mes"), OperadoresFiltros.Distinto);
+                vSql.Where(new TField("A", "Ano"), OperadoresFiltros.Diferente);
+                vSql.Where(new TField("A", "Mes"), OperadoresFiltros.Diferente);
 
                 // A blank EstadoEmp skips the employee-state filter. A null EstadoEmp throws here,
                 // and the catch block turns it into a false result.
@@ -611,7 +611,7 @@ namespace WELVAVEX.Planillas
                     vSql.Where(new TField("E", "Estado"), OperadoresFiltros.Igual, new TValue(this.cols.EstadoEmp));
                 }
 
-                vSql.OrdenBy(aAxxxxMM, TipoOrden.Desc);
+                vSql.OrdenBy(aAxxxxMM, TipoOrden.Descendente);
 
                 if (vSql.Open())
                 {
@@ -696,7 +696,7 @@ namespace WELVAVEX.Planillas
                 }
                 // An empty alias orders by the computed NomCompleto alias rather than by a table
                 // column.
-                vSql.OrdenBy("", "NomCompleto", TipoOrden.ASC);
+                vSql.OrdenBy("", "NomCompleto", TipoOrden.Ascendente);
                 if (vSql.Open())
                 {
                     if (vSql.RowCount > 0)
@@ -745,18 +745,18 @@ namespace WELVAVEX.Planillas
                 TExpOperation oSalario = new TExpOperation(oSumIngr, OperacionExp.Resta, new TField("A", "Deducciones"), "Salario");
 
                 TCase cPeriodo = new TCase(new TField("A", "Mes"), "Periodo");
-                cPeriodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
-                cPeriodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("A", "Ano"), TypeField.Cadena), " - "));
+                cPeriodo.AddWhen(new TValue(1), new TConcat(new TValue("Enero"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(2), new TConcat(new TValue("Febrero"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(3), new TConcat(new TValue("Marzo"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(4), new TConcat(new TValue("Abril"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(5), new TConcat(new TValue("Mayo"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(6), new TConcat(new TValue("Junio"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(7), new TConcat(new TValue("Julio"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(8), new TConcat(new TValue("Agosto"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(9), new TConcat(new TValue("Septiembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(10), new TConcat(new TValue("Octubre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(11), new TConcat(new TValue("Noviembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
+                cPeriodo.AddWhen(new TValue(12), new TConcat(new TValue("Diciembre"), new TCast(new TField("A", "Ano"), TypeField.Varchar), " - "));
 
                 TQuery vSql = new TQuery(this._Transaccion.Conexion);
                 vSql.Selected(new TField("A", "Empresa"));
@@ -790,10 +790,10 @@ namespace WELVAVEX.Planillas
                 {
                     vSql.Where(new TField("E", "Estado"), OperadoresFiltros.Igual, new TValue(this.cols.EstadoEmp));
                 }
-                vSql.Where(new TField("A", "Empleado"), OperadoresFiltros.Distinto);
+                vSql.Where(new TField("A", "Empleado"), OperadoresFiltros.Diferente);
                 vSql.Where(new TField("A", "Ano"), OperadoresFiltros.Igual, new TValue(this.cols.Anno));
                 vSql.Where(new TField("A", "Mes"), OperadoresFiltros.Igual, new TValue(this.cols.Mes));
-                vSql.OrdenBy("", "NomCompleto", TipoOrden.ASC);
+                vSql.OrdenBy("", "NomCompleto", TipoOrden.Ascendente);
                 if (vSql.Open())
                 {
                     if (vSql.RowCount > 0)

@@ -296,7 +296,7 @@ namespace WELVAVEX.Planillas
                 // Only cheques with Monto above zero and no FechaCierre are listed, so zero-amount
                 // and closed cheques never show up here, whatever the other filters are.
                 clsSql.Where(new TField("A", "Monto"), OperadoresFiltros.Mayor, new TValue(0));
-                clsSql.Where(new TField("A", "FechaCierre"), OperadoresFiltros.EsNulo, null);
+                clsSql.Where(new TField("A", "FechaCierre"), OperadoresFiltros.Es_Nulo, null);
 
                 // Results are ordered by payee and then by date, and ColsList keeps that order.
                 clsSql.OrdenBy(new TField("A", "PagarA"));

@@ -40,11 +40,11 @@ namespace WELVAVEX.Planillas
                 qry.SetValue("Monto", new TValue(Cols.Monto));
                 qry.SetValue("Concepto", new TValue(Cols.Concepto));
                 qry.SetValue("FechaCierre", new TValue(Cols.FechaCierre));
-                qry.Where(new TField("Empresa"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empresa));
-                qry.Where(new TField("Empleado"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empleado));
-                qry.Where(new TField("TipoPlanilla"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoPlanilla));
-                qry.Where(new TField("NumNomina"), OperadoresFiltros.IgualIgual, new TValue(Cols.NumNomina));
-                qry.Where(new TField("TipoNota"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoNota));
+                qry.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                qry.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                qry.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                qry.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                qry.Where(new TField("TipoNota"), OperadoresFiltros.Igual, new TValue(Cols.TipoNota));
 
                 if (!qry.Execute())
                 {
@@ -73,11 +73,11 @@ namespace WELVAVEX.Planillas
                 bool result = true;
                 TDelete qry = new TDelete(_Transaccion.Conexion);
                 qry.Table = "Pl_NotasGen";
-                qry.Where(new TField("Empresa"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empresa));
-                qry.Where(new TField("Empleado"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empleado));
-                qry.Where(new TField("TipoPlanilla"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoPlanilla));
-                qry.Where(new TField("NumNomina"), OperadoresFiltros.IgualIgual, new TValue(Cols.NumNomina));
-                qry.Where(new TField("TipoNota"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoNota));
+                qry.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                qry.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                qry.Where(new TField("TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                qry.Where(new TField("NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                qry.Where(new TField("TipoNota"), OperadoresFiltros.Igual, new TValue(Cols.TipoNota));
 
                 if (!qry.Execute())
                 {
@@ -105,8 +105,8 @@ namespace WELVAVEX.Planillas
                 // when the employee is inactive. A note whose employee row is missing is not
                 // found.
                 TJoin Join = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
-                Join.Where(new TField("E", "Empresa"), OperadoresFiltros.IgualIgual, new TField("A", "Empresa"));
-                Join.Where(new TField("E", "Empleado"), OperadoresFiltros.IgualIgual, new TField("A", "Empleado"));
+                Join.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Join.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
                 TQuery qry = new TQuery(_Transaccion.Conexion);
                 qry.Selected(new TField("A", "Empresa"));
@@ -133,11 +133,11 @@ namespace WELVAVEX.Planillas
                 qry.From(new TFrom("Pl_NotasGen", "A", true));
                 qry.From(Join);
 
-                qry.Where(new TField("A", "Empresa"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empresa));
-                qry.Where(new TField("A", "Empleado"), OperadoresFiltros.IgualIgual, new TValue(Cols.Empleado));
-                qry.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoPlanilla));
-                qry.Where(new TField("A", "NumNomina"), OperadoresFiltros.IgualIgual, new TValue(Cols.NumNomina));
-                qry.Where(new TField("A", "TipoNota"), OperadoresFiltros.IgualIgual, new TValue(Cols.TipoNota));
+                qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                qry.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(Cols.TipoPlanilla));
+                qry.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(Cols.NumNomina));
+                qry.Where(new TField("A", "TipoNota"), OperadoresFiltros.Igual, new TValue(Cols.TipoNota));
 
                 // Clear runs before the new table is added, so Tables[0] is always this query's
                 // result.
@@ -221,11 +221,11 @@ namespace WELVAVEX.Planillas
                 List<TRegPLNotasGen> list = new List<TRegPLNotasGen>();
 
                 TJoin Join = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
-                Join.Where(new TField("E", "Empresa"), OperadoresFiltros.IgualIgual, new TField("A", "Empresa"));
-                Join.Where(new TField("E", "Empleado"), OperadoresFiltros.IgualIgual, new TField("A", "Empleado"));
+                Join.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
+                Join.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
                 // Employees with Estado "I" are dropped in the join itself, so their notes never
                 // reach the list, even when they match every other filter.
-                Join.Where(new TField("E", "Estado"), OperadoresFiltros.Distinto, new TValue("I"));
+                Join.Where(new TField("E", "Estado"), OperadoresFiltros.Diferente, new TValue("I"));
 
                 TQuery qry = new TQuery(_Transaccion.Conexion);
                 qry.Selected(new TField("A", "Empresa"));
@@ -255,28 +255,28 @@ namespace WELVAVEX.Planillas
                 // open positive notes of active employees are returned.
                 if (pParam.Empresa > 0)
                 {
-                    qry.Where(new TField("A", "Empresa"), OperadoresFiltros.IgualIgual, new TValue(pParam.Empresa));
+                    qry.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 }
                 if (pParam.Empleado > 0)
                 {
-                    qry.Where(new TField("A", "Empleado"), OperadoresFiltros.IgualIgual, new TValue(pParam.Empleado));
+                    qry.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pParam.Empleado));
                 }
                 if (pParam.TipoPlanilla > 0)
                 {
-                    qry.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.IgualIgual, new TValue(pParam.TipoPlanilla));
+                    qry.Where(new TField("A", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(pParam.TipoPlanilla));
                 }
                 if (pParam.NumNomina > 0)
                 {
-                    qry.Where(new TField("A", "NumNomina"), OperadoresFiltros.IgualIgual, new TValue(pParam.NumNomina));
+                    qry.Where(new TField("A", "NumNomina"), OperadoresFiltros.Igual, new TValue(pParam.NumNomina));
                 }
                 // The parameter is TipoDoc, but it filters the TipoNota column.
                 if (pParam.TipoDoc > 0)
                 {
-                    qry.Where(new TField("A", "TipoNota"), OperadoresFiltros.IgualIgual, new TValue(pParam.TipoDoc));
+                    qry.Where(new TField("A", "TipoNota"), OperadoresFiltros.Igual, new TValue(pParam.TipoDoc));
                 }
                 if (pParam.CtaBancaria > 0)
                 {
-                    qry.Where(new TField("A", "CtaBancaria"), OperadoresFiltros.IgualIgual, new TValue(pParam.CtaBancaria));
+                    qry.Where(new TField("A", "CtaBancaria"), OperadoresFiltros.Igual, new TValue(pParam.CtaBancaria));
                 }
 
                 // Only positive amounts are listed, so zero and negative notes never appear here
@@ -284,7 +284,7 @@ namespace WELVAVEX.Planillas
                 qry.Where(new TField("A", "Monto"), OperadoresFiltros.Mayor, new TValue(0));
 
                 // Notes with a closing date are left out, so only open notes are returned.
-                qry.Where(new TField("A", "FechaCierre"), OperadoresFiltros.Nulo, null);
+                qry.Where(new TField("A", "FechaCierre"), OperadoresFiltros.Es_Nulo, null);
 
                 // The first sort key is the computed alias NomCompleto, so it is given with an
                 // empty table prefix. The rows come back grouped by employee name, then by payroll

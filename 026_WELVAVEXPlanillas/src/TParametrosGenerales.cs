@@ -393,7 +393,7 @@ namespace WELVAVEX.Planillas
                 update.SetValue("URL_ServicioArchivos", new TValue(Cols.URL_ServicioArchivos));
                 // Only the row matching Cols.ID is changed; with ID 0 no row matches, which still
                 // counts as success here if Execute reports no error.
-                update.Where(new TField("ID"), OperadoresFiltros.IgualQue, new TValue(Cols.ID));
+                update.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 				if(!update.Execute())
 				{
 					Metodos.Save_Msg(this, update.MSG_Error, "Modificar");
@@ -421,7 +421,7 @@ namespace WELVAVEX.Planillas
 				bool respuesta = true;
 				var delete = new TDelete(_Transaccion.Conexion);
 				delete.Table = "PL_ParametrosGenerales";
-				delete.Where(new TField("ID"), OperadoresFiltros.IgualQue, new TValue(Cols.ID));
+				delete.Where(new TField("ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 				if(!delete.Execute())
 				{
 					Metodos.Save_Msg(this, delete.MSG_Error, "Eliminar");
@@ -472,7 +472,7 @@ namespace WELVAVEX.Planillas
 				// loaded into Cols, so the settings are expected to live in a single row.
 				if (Cols.ID > 0)
 				{
-					query.Where(new TField("A","ID"), OperadoresFiltros.IgualQue, new TValue(Cols.ID));
+					query.Where(new TField("A","ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
 				}
 				
 				if(query.Open())
@@ -593,7 +593,7 @@ namespace WELVAVEX.Planillas
 				// An Id of zero or less lists every settings row.
 				if (pParam.Id > 0)
 				{
-					query.Where(new TField("A","ID"), OperadoresFiltros.IgualQue, new TValue(pParam.Id));
+					query.Where(new TField("A","ID"), OperadoresFiltros.Igual, new TValue(pParam.Id));
 				}
 				
 				if(query.Open())

@@ -123,7 +123,7 @@ namespace WELVAVEX.Planillas
                 q.SetValue("Aporte_NormaReparto", new TValue(Cols.Aporte_NormaReparto));
                 // The Empresa filter restricts the update to one company's row. Without it every
                 // company's settings would be overwritten.
-                q.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
+                q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
                 q.SetValue("Centro_Costo2", new TValue(Cols.Centro_Costo2));
                 q.SetValue("Centro_Costo3", new TValue(Cols.Centro_Costo3));
                 q.SetValue("Centro_Costo4", new TValue(Cols.Centro_Costo4));
@@ -168,7 +168,7 @@ namespace WELVAVEX.Planillas
                 q.SetValue("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
                 q.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
                 // The Empresa filter limits the change to the one company in Cols.Empresa.
-                q.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
+                q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
 
                 if (!q.Execute())
                 {
@@ -204,7 +204,7 @@ namespace WELVAVEX.Planillas
 
                 q.Table = "PL_ParametrosPlanilla";
                 // Removing this filter would delete the settings of every company.
-                q.Where(new TField("Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
+                q.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
 
                 if (!q.Execute())
                 {
@@ -315,7 +315,7 @@ namespace WELVAVEX.Planillas
 
                 // Alias "A" must match the alias used in every TField above and in the Where.
                 q.From(new TFrom("PL_ParametrosPlanilla", "A", true));
-                q.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(Cols.Empresa));
+                q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
 
                 if (q.Open())
                 {
@@ -553,7 +553,7 @@ namespace WELVAVEX.Planillas
                 q.From(new TFrom("PL_ParametrosPlanilla", "A", true));
                 // Any Empresa of zero or below means no filter.
                 if (pParam.Empresa > 0)
-                    q.Where(new TField("A", "Empresa"), OperadoresFiltros.oIgual, new TValue(pParam.Empresa));
+                    q.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa));
                 if(q.Open())
                 {
                     // An empty result returns false with a fixed message and is not logged.

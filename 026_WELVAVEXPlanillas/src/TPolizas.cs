@@ -221,7 +221,7 @@ namespace WELVAVEX.Planillas
                     pQ.Where(new TField("A", "Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
                 }
                 // Ascending order by Descripcion is the order callers receive in ColsList.
-                pQ.OrdenBy("A", "Descripcion", TipoOrden.ASC);
+                pQ.OrdenBy("A", "Descripcion", TipoOrden.Ascendente);
                 if (pQ.Open())
                 {
                     if (pQ.RowCount > 0)
@@ -304,10 +304,10 @@ namespace WELVAVEX.Planillas
                 TStoreProcedure pSP = new TStoreProcedure(base._Transaccion.Conexion);
                 pSP.ResultData = true;
                 pSP.SpName = "PL_ConsecutivoWeb";
-                pSP.Param(new TValue(Cols.Empresa), TTipoParamSP.InParam);
+                pSP.Param(new TValue(Cols.Empresa), TTipoParamSP.Input);
                 // The counter name is passed as a fixed string, so this procedure serves several
                 // sequences selected by name.
-                pSP.Param(new TValue("POLIZAS"), TTipoParamSP.InParam);
+                pSP.Param(new TValue("POLIZAS"), TTipoParamSP.Input);
                 if (!pSP.Execute())
                 {
                     base.MsgError = pSP.MSG_Error;

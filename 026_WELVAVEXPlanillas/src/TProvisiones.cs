@@ -260,7 +260,7 @@ namespace WELVAVEX.Planillas
                 }
                 // Rows come back ordered by Descripcion in ascending order, so ColsList follows
                 // that order.
-                sql.OrdenBy("A", "Descripcion", TipoOrden.ASC);
+                sql.OrdenBy("A", "Descripcion", TipoOrden.Ascendente);
                 if (sql.Open())
                 {
                     if (sql.RowCount > 0)

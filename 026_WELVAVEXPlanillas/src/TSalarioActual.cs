@@ -45,11 +45,11 @@ namespace WELVAVEX.Planillas
 				Update.SetValue ("TipoClasificacion", new TValue(Cols.TipoClasificacion));
 				// These five columns identify one entry; only the non-key columns above are
 				// rewritten. To change a key field, delete the entry and save it again.
-				Update.Where (new TField ("Empresa"),OperadoresFiltros._Igual,new TValue(Cols.Empresa));
-				Update.Where (new TField ("TipoPlanilla"),OperadoresFiltros._Igual,new TValue(Cols.TipoPlanilla));
-				Update.Where (new TField ("Empleado"),OperadoresFiltros._Igual,new TValue(Cols.Empleado));
-				Update.Where (new TField ("IngresoDeduccion"),OperadoresFiltros._Igual,new TValue(Cols.IngresoDeduccion));
-				Update.Where (new TField ("Tipo"),OperadoresFiltros._Igual,new TValue(Cols.Tipo));
+				Update.Where (new TField ("Empresa"),OperadoresFiltros.Igual,new TValue(Cols.Empresa));
+				Update.Where (new TField ("TipoPlanilla"),OperadoresFiltros.Igual,new TValue(Cols.TipoPlanilla));
+				Update.Where (new TField ("Empleado"),OperadoresFiltros.Igual,new TValue(Cols.Empleado));
+				Update.Where (new TField ("IngresoDeduccion"),OperadoresFiltros.Igual,new TValue(Cols.IngresoDeduccion));
+				Update.Where (new TField ("Tipo"),OperadoresFiltros.Igual,new TValue(Cols.Tipo));
 
 				if(!Update.Execute())
 				{
@@ -80,11 +80,11 @@ namespace WELVAVEX.Planillas
 				Delete.Table = "PL_SalarioActual";
 				// Uses the same five-column key as Modificar, so at most the one matching entry is
 				// targeted.
-				Delete.Where (new TField ("Empresa"),OperadoresFiltros._Igual,new TValue(Cols.Empresa));
-				Delete.Where (new TField ("TipoPlanilla"),OperadoresFiltros._Igual,new TValue(Cols.TipoPlanilla));
-				Delete.Where (new TField ("Empleado"),OperadoresFiltros._Igual,new TValue(Cols.Empleado));
-				Delete.Where (new TField ("IngresoDeduccion"),OperadoresFiltros._Igual,new TValue(Cols.IngresoDeduccion));
-				Delete.Where (new TField ("Tipo"),OperadoresFiltros._Igual,new TValue(Cols.Tipo));
+				Delete.Where (new TField ("Empresa"),OperadoresFiltros.Igual,new TValue(Cols.Empresa));
+				Delete.Where (new TField ("TipoPlanilla"),OperadoresFiltros.Igual,new TValue(Cols.TipoPlanilla));
+				Delete.Where (new TField ("Empleado"),OperadoresFiltros.Igual,new TValue(Cols.Empleado));
+				Delete.Where (new TField ("IngresoDeduccion"),OperadoresFiltros.Igual,new TValue(Cols.IngresoDeduccion));
+				Delete.Where (new TField ("Tipo"),OperadoresFiltros.Igual,new TValue(Cols.Tipo));
 
 				if(!Delete.Execute())
 				{
@@ -118,8 +118,8 @@ namespace WELVAVEX.Planillas
 
 				TDelete Delete = new TDelete(_Transaccion.Conexion);
 				Delete.Table = "PL_SalarioActual";
-				Delete.Where (new TField ("Empresa"),OperadoresFiltros._Igual,new TValue(Cols.Empresa));
-				Delete.Where (new TField ("Empleado"),OperadoresFiltros._Igual,new TValue(Cols.Empleado));
+				Delete.Where (new TField ("Empresa"),OperadoresFiltros.Igual,new TValue(Cols.Empresa));
+				Delete.Where (new TField ("Empleado"),OperadoresFiltros.Igual,new TValue(Cols.Empleado));
 
 				if(!Delete.Execute())
 				{
@@ -166,11 +166,11 @@ namespace WELVAVEX.Planillas
 				Query.Selected(new TField ("A", "TipoClasificacion"));
 
 				Query.From(new TFrom("PL_SalarioActual","A",true));
-				Query.Where(new TField ("A", "Empresa"), OperadoresFiltros._Igual,new TValue(Cols.Empresa));
-				Query.Where (new TField ("A", "TipoPlanilla"),OperadoresFiltros._Igual,new TValue(Cols.TipoPlanilla));
-				Query.Where (new TField ("A", "Empleado"),OperadoresFiltros._Igual,new TValue(Cols.Empleado));
-				Query.Where (new TField ("A", "IngresoDeduccion"),OperadoresFiltros._Igual,new TValue(Cols.IngresoDeduccion));
-				Query.Where (new TField ("A", "Tipo"),OperadoresFiltros._Igual,new TValue(Cols.Tipo));
+				Query.Where(new TField ("A", "Empresa"), OperadoresFiltros.Igual,new TValue(Cols.Empresa));
+				Query.Where (new TField ("A", "TipoPlanilla"),OperadoresFiltros.Igual,new TValue(Cols.TipoPlanilla));
+				Query.Where (new TField ("A", "Empleado"),OperadoresFiltros.Igual,new TValue(Cols.Empleado));
+				Query.Where (new TField ("A", "IngresoDeduccion"),OperadoresFiltros.Igual,new TValue(Cols.IngresoDeduccion));
+				Query.Where (new TField ("A", "Tipo"),OperadoresFiltros.Igual,new TValue(Cols.Tipo));
 
 				if (Query.Open())
 				{
@@ -288,28 +288,28 @@ namespace WELVAVEX.Planillas
 				// and Tipo null or empty, every row in PL_SalarioActual is listed.
 				if (pParam.Empresa > 0)
 				{
-					Query.Where (new TField ("A", "Empresa"),OperadoresFiltros._like,new TValue(pParam.Empresa));
+					Query.Where (new TField ("A", "Empresa"),OperadoresFiltros.Parecido,new TValue(pParam.Empresa));
 				}
 
 				if (pParam.TipoPlanilla > 0)
 				{
-					Query.Where (new TField ("A", "TipoPlanilla"),OperadoresFiltros._Igual,new TValue(pParam.TipoPlanilla));
+					Query.Where (new TField ("A", "TipoPlanilla"),OperadoresFiltros.Igual,new TValue(pParam.TipoPlanilla));
 				}
 
 				if (pParam.Empleado > 0)
 				{
-					Query.Where (new TField ("A", "Empleado"),OperadoresFiltros._Igual,new TValue(pParam.Empleado));
+					Query.Where (new TField ("A", "Empleado"),OperadoresFiltros.Igual,new TValue(pParam.Empleado));
 				}
 
 				if (pParam.Ingreso > 0)
 				{
-					Query.Where (new TField ("A", "IngresoDeduccion"),OperadoresFiltros._Igual,new TValue(pParam.Ingreso));
+					Query.Where (new TField ("A", "IngresoDeduccion"),OperadoresFiltros.Igual,new TValue(pParam.Ingreso));
 				}
 
 				// Tipo is a string key, so null and "" both mean no filter on it.
 				if (pParam.Tipo != null && pParam.Tipo.Length > 0)
 				{
-					Query.Where (new TField ("A", "Tipo"),OperadoresFiltros._Igual,new TValue(pParam.Tipo));
+					Query.Where (new TField ("A", "Tipo"),OperadoresFiltros.Igual,new TValue(pParam.Tipo));
 				}
 
 				if (Query.Open())

@@ -254,7 +254,7 @@ namespace WELVAVEX.Planillas
                 }
 
 
-                s.OrdenBy("A", "Descripcion", TipoOrden.ASC);
+                s.OrdenBy("A", "Descripcion", TipoOrden.Ascendente);
 
                 if (s.Open())
                 {

@@ -135,7 +135,7 @@ namespace WELVAVEX.Planillas
              try
              {
                 TRegSicere vEmpresaTemp = new TRegSicere();
-                TJoin mJoin = new TJoin(TTipoJoin.Inner_Join, "Pl_Empleados", "E");
+                TJoin mJoin = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
                 mJoin.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
                 mJoin.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
@@ -286,7 +286,7 @@ namespace WELVAVEX.Planillas
             {
                 List<TRegSicere> mList = new List<TRegSicere>();
 
-                TJoin mJoin = new TJoin(TTipoJoin.Inner_Join, "Pl_Empleados", "E");
+                TJoin mJoin = new TJoin(TTipoJoin.Inner, "Pl_Empleados", "E");
                 mJoin.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
                 mJoin.Where(new TField("E", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
 
@@ -360,7 +360,7 @@ namespace WELVAVEX.Planillas
 
                 // Ordering uses the computed column alias, so results come out alphabetically by
                 // surname first.
-                mQry.OrdenBy("", "NomCompleto", TipoOrden.ASC);
+                mQry.OrdenBy("", "NomCompleto", TipoOrden.Ascendente);
 
                 if (mQry.Open())
                 {

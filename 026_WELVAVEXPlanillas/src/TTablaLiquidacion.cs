@@ -45,7 +45,7 @@ namespace WELVAVEX.Planillas
                 // TGetDate stamps the change time, so any Usuario_Fecha_Actualiza already in Cols
                 // is ignored.
                 Sql.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
-                Sql.Where(new TField("id"), OperadoresFiltros.Equal, new TValue(Cols.id));
+                Sql.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 if (!Sql.Execute())
                 {
                     Metodos.Save_Msg(this, Sql.MSG_Error, "Modificar");
@@ -74,7 +74,7 @@ namespace WELVAVEX.Planillas
                 TDelete Sql = new TDelete(_Transaccion.Conexion);
 
                 Sql.Table = "PL_TablaLiquidacion";
-                Sql.Where(new TField("id"), OperadoresFiltros.Equal, new TValue(Cols.id));
+                Sql.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 if (!Sql.Execute())
                 {
                     Metodos.Save_Msg(this, Sql.MSG_Error, "Eliminar");
@@ -114,13 +114,13 @@ namespace WELVAVEX.Planillas
                 // Next_Identity falls through to the exact-match branch.
                 if (Cols.id > 0)
                 {
-                    Sql.Where(new TField("id"), OperadoresFiltros.Equal, new TValue(Cols.id));
+                    Sql.Where(new TField("id"), OperadoresFiltros.Igual, new TValue(Cols.id));
                 }
                 else
                 {
-                    Sql.Where(new TField("A","Tipo"), OperadoresFiltros.Equal, new TValue(Cols.Tipo));
-                    Sql.Where(new TField("A","Desde"), OperadoresFiltros.Equal, new TValue(Cols.Desde));
-                    Sql.Where(new TField("A","Hasta"), OperadoresFiltros.Equal, new TValue(Cols.Hasta));
+                    Sql.Where(new TField("A","Tipo"), OperadoresFiltros.Igual, new TValue(Cols.Tipo));
+                    Sql.Where(new TField("A","Desde"), OperadoresFiltros.Igual, new TValue(Cols.Desde));
+                    Sql.Where(new TField("A","Hasta"), OperadoresFiltros.Igual, new TValue(Cols.Hasta));
                 }
                 if (Sql.Open())
                 {
@@ -216,15 +216,15 @@ namespace WELVAVEX.Planillas
                 Sql.From(new TFrom("PL_TablaLiquidacion", "A", true));
                 if (pParam.TipoDoc > 0)
                 {
-                    Sql.Where(new TField("A", "Tipo"), OperadoresFiltros.Equal, new TValue(pParam.TipoDoc));
+                    Sql.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pParam.TipoDoc));
                 }
                 if (pParam.DesdeR > 0)
                 {
-                    Sql.Where(new TField("A", "Desde"), OperadoresFiltros.Equal, new TValue(pParam.DesdeR));
+                    Sql.Where(new TField("A", "Desde"), OperadoresFiltros.Igual, new TValue(pParam.DesdeR));
                 }
                 if (pParam.HastaR > 0)
                 {
-                    Sql.Where(new TField("A", "Hasta"), OperadoresFiltros.Equal, new TValue(pParam.HastaR));
+                    Sql.Where(new TField("A", "Hasta"), OperadoresFiltros.Igual, new TValue(pParam.HastaR));
                 }
                 if (Sql.Open())
                 {
@@ -278,11 +278,11 @@ namespace WELVAVEX.Planillas
                 Sql.Selected(new TField("A", "Usuario_Modifica"));
                 Sql.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
                 Sql.From(new TFrom("PL_TablaLiquidacion", "A", true));
-                Sql.Where(new TField("A", "Tipo"), OperadoresFiltros.Equal, new TValue(Tipo));
+                Sql.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(Tipo));
                 // The value is on the left and the column on the right, so this reads as Dias >=
                 // Desde.
-                Sql.Where(new TValue(Dias), OperadoresFiltros.GreaterThanOrEqualTo, new TField("A", "Desde"));
-                Sql.Where(new TValue(Dias), OperadoresFiltros.LessThanOrEqualTo, new TField("A", "Hasta"));
+                Sql.Where(new TValue(Dias), OperadoresFiltros.MayorOIgual, new TField("A", "Desde"));
+                Sql.Where(new TValue(Dias), OperadoresFiltros.MenorOIgual, new TField("A", "Hasta"));
                 if (Sql.Open())
                 {
                     if (Sql.RowCount > 0)

@@ -43,7 +43,7 @@ namespace WELVAVEX.Planillas
                 Sql.SetValue("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
                 Sql.SetValue("Usuario_Fecha_Actualiza", new TGetDate());
                 // Rows are keyed on Id, written with a capital I, not id as in TTablaLiquidacion.
-                Sql.Where(new TField("Id"), OperadoresFiltros.Equal, new TValue(Cols.Id));
+                Sql.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(Cols.Id));
                 if (!Sql.Execute())
                 {
                     Metodos.Save_Msg(this, Sql.MSG_Error, "Modificar");
@@ -68,7 +68,7 @@ namespace WELVAVEX.Planillas
                 TDelete Sql = new TDelete(_Transaccion.Conexion);
 
                 Sql.Table = "PL_TipoJornada";
-                Sql.Where(new TField("Id"), OperadoresFiltros.Equal, new TValue(Cols.Id));
+                Sql.Where(new TField("Id"), OperadoresFiltros.Igual, new TValue(Cols.Id));
                 if (!Sql.Execute())
                 {
                     Metodos.Save_Msg(this, Sql.MSG_Error, "Eliminar");
@@ -103,7 +103,7 @@ namespace WELVAVEX.Planillas
                 Sql.Selected(new TField("A", "Usuario_Modifica"));
                 Sql.Selected(new TField("A", "Usuario_Fecha_Actualiza"));
                 Sql.From(new TFrom("PL_TipoJornada", "A", true));
-                Sql.Where(new TField("A","Id"), OperadoresFiltros.Equal, new TValue(Cols.Id));
+                Sql.Where(new TField("A","Id"), OperadoresFiltros.Igual, new TValue(Cols.Id));
                 if (Sql.Open())
                 {
                     if (Sql.RowCount > 0)
@@ -189,13 +189,13 @@ namespace WELVAVEX.Planillas
                 Sql.From(new TFrom("PL_TipoJornada", "A", true));
                 if (pParam.Id > 0)
                 {
-                    Sql.Where(new TField("A", "Id"), OperadoresFiltros.Equal, new TValue(pParam.Id));
+                    Sql.Where(new TField("A", "Id"), OperadoresFiltros.Igual, new TValue(pParam.Id));
                 }
                 // The non-short-circuit & still runs the second test when Descripcion is null.
                 // That is harmless here, because comparing null to "" just returns false.
                 if ((pParam.Descripcion != null) & (pParam.Descripcion != ""))
                 {
-                    Sql.Where(new TField("A", "Descripcion"), OperadoresFiltros.Equal, new TValue(pParam.Descripcion));
+                    Sql.Where(new TField("A", "Descripcion"), OperadoresFiltros.Igual, new TValue(pParam.Descripcion));
                 }
                 // The list is ordered by Descripcion. The Descripcion filter is an exact match,
                 // not a partial one.

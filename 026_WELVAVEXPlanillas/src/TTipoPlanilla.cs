@@ -38,7 +38,7 @@ namespace WELVAVEX.Planillas
                 List<TRegTipoPlanilla> TipoPlanillas = new List<TRegTipoPlanilla>();
                 // vNumPer is built but never added to the query, so it has no effect on the
                 // result.
-                TCast vNumPer = new TCast(new TField("T", "NumNonima"), TypeField.decimals);
+                TCast vNumPer = new TCast(new TField("T", "NumNonima"), TypeField.Float);
 
                 TQuery sQuery = new TQuery(_Transaccion.Conexion);
                 sQuery.Selected(new TField("T", "NumNomina"));
@@ -52,7 +52,7 @@ namespace WELVAVEX.Planillas
                 sQuery.Where(new TField("T", "empresa"), OperadoresFiltros.Igual, new TValue(pempresa));
                 sQuery.Where(new TField("T", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(ptipoplanilla));
                 
-                sQuery.OrdenBy("T", "NumNomina", TipoOrden.Descending);
+                sQuery.OrdenBy("T", "NumNomina", TipoOrden.Descendente);
 
                 if (sQuery.Open())
                 {
@@ -299,7 +299,7 @@ namespace WELVAVEX.Planillas
 
             sQuery.Table = "pl_TipoPlanilla";
 
-            sQuery.SetValue("NumNomina", new TExpOperation(new TField("NumNomina"), OperacionExp.Sum, new TValue(1)));
+            sQuery.SetValue("NumNomina", new TExpOperation(new TField("NumNomina"), OperacionExp.Suma, new TValue(1)));
 
             sQuery.SetValue("AnoProceso", new TValue(Cols.AnoProceso));
 
@@ -491,7 +491,7 @@ namespace WELVAVEX.Planillas
             #endregion
 
             #region Orden de Resultados
-            sQuery.OrdenBy("A", "Descripcion", TipoOrden.Ascending);
+            sQuery.OrdenBy("A", "Descripcion", TipoOrden.Ascendente);
             #endregion
 
             if (sQuery.Open())
@@ -641,7 +641,7 @@ namespace WELVAVEX.Planillas
                 // For AnoProceso 2023 and MesProceso 7 the text is "2023/7/01", read as the first
                 // day of that month. The result column is named Desde, so Record_Col fills only
                 // FechaDesde and leaves the other fields at their defaults.
-                sQuery.Selected(new TConvertToDatetime(new TConcat(new TConcat(new TCast(new TField("A", "AnoProceso"), TypeField.decimals), new TCast(new TField("A", "MesProceso"), TypeField.decimals), "/"), new TValue("01"), "Desde", "/"),"111","Desde"));
+                sQuery.Selected(new TConvertToDatetime(new TConcat(new TConcat(new TCast(new TField("A", "AnoProceso"), TypeField.Float), new TCast(new TField("A", "MesProceso"), TypeField.Float), "/"), new TValue("01"), "Desde", "/"),"111","Desde"));
                 sQuery.From(new TFrom("Pl_TipoPlanilla", "A", true));
                 sQuery.From(JoinPlanilla);
 

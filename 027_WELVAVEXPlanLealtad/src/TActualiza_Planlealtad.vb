@@ -352,7 +352,7 @@ Namespace WELVAVEX.PlanLealtad
                 Query.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
                 ' Any filter type other than Nombre or Id lists every colour of the company.
                 If Param.TipoFiltro = TParam.Nombre Then
-                    Query.Where(New TField("A", "Color_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                    Query.Where(New TField("A", "Color_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
                     Query.Where(New TField("A", "Color_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If

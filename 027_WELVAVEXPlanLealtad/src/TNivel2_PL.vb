@@ -257,7 +257,7 @@ Namespace WELVAVEX.PlanLealtad
                 ' With Cadena the name must contain the text, with Codigo the id must match
                 ' exactly, and any other type filters only by company and level 1.
                 If Param.TipoFiltro = TParam.Cadena Then
-                    MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                    MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
@@ -324,7 +324,7 @@ Namespace WELVAVEX.PlanLealtad
                 MQuery.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
 
                 If Param.TipoFiltro = TParam.Cadena Then
-                    MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                    MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     MQuery.Where(New WELVAVEX.AccesoDatos.TField("A", "Nivel2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If

@@ -137,7 +137,7 @@ Namespace WELVAVEX.PlanLealtad
                 MQuery.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
                 MQuery.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel2))
                 If Param.TipoFiltro = TParam.Cadena Then
-                    MQuery.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Contiene, New TConjunto(Param.Nombre))
+                    MQuery.Where(New TField("A", "Nivel3_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Codigo Then
                     MQuery.Where(New TField("A", "Nivel3_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If

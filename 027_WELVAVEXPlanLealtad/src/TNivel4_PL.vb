@@ -200,7 +200,7 @@ Public Class TNivel4_PL
             ' Any other filter type adds no extra condition, so every entry under the parent is
             ' listed.
             If Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Consulta.Where(New TField("A", "Nivel4_id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
@@ -262,7 +262,7 @@ Public Class TNivel4_PL
             Consulta.Where(New TField("Nivel3_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel3))
 
             If Param.TipoFiltro = TParam.Nombre Then
-                Consulta.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Like, New TConjunto(Param.Nombre))
+                Consulta.Where(New TField("A", "Nivel4_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
                 Consulta.Where(New TField("A", "Nivel4_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -313,7 +313,7 @@ Namespace WELVAVEX.PlanLealtad
                 ElseIf Param.TipoFiltro = TParam.Nombre Then 'Construyendo el nombre
                     ' Only the Id and Nombre filter types narrow the result. Any other TipoFiltro
                     ' lists every row of the company.
-                    vQuery.Where(New TField("Ubicacion_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                    vQuery.Where(New TField("Ubicacion_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 End If
 
                 'Agrupamientos y Ordenamientos
@@ -545,20 +545,20 @@ Namespace WELVAVEX.PlanLealtad
             Try
 
                 ' Define los Joins
-                Dim vJoin1 As New TJoin(TTipoJoin.Inner_Join, "Nivel2", "B")
+                Dim vJoin1 As New TJoin(TTipoJoin.Inner, "Nivel2", "B")
                 vJoin1.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
                 vJoin1.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 vJoin1.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TField("B", "Nivel1_id"))
                 vJoin1.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(pNivel1_Id))
                 vJoin1.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(pNivel2_Id))
 
-                Dim vJoin2 As New TJoin(TTipoJoin.Inner_Join, "Nivel3", "C")
+                Dim vJoin2 As New TJoin(TTipoJoin.Inner, "Nivel3", "C")
                 vJoin2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
                 vJoin2.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TField("C", "Nivel1_id"))
                 vJoin2.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("C", "Nivel2_id"))
                 vJoin2.Where(New TField("C", "Nivel3_id"), OperadoresFiltros.Igual, New TValue(pNivel3_Id))
 
-                Dim vJoin3 As New TJoin(TTipoJoin.Inner_Join, "Nivel4", "D")
+                Dim vJoin3 As New TJoin(TTipoJoin.Inner, "Nivel4", "D")
                 vJoin3.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
                 vJoin3.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TField("D", "Nivel1_id"))
                 vJoin3.Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("D", "Nivel2_id"))

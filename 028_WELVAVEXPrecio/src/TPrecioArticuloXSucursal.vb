@@ -392,7 +392,7 @@ Public Class TPrecioArticuloXSucursal
             Consult.Where(New TField("A", "Emp_Id"), Nothing, New TValue(Param.Empresa))
             Consult.Where(New TField("A", "Suc_Id"), Nothing, New TValue(Param.Sucursal))
             Consult.Where(New TField("A", "PAxS_Estado"), Nothing, New TValue(Param.Estado))
-            Consult.OrdenBy("B", "Articulo_Nombre", TipoOrden.Asc)
+            Consult.OrdenBy("B", "Articulo_Nombre", TipoOrden.Ascendente)
             If Consult.Open Then
                 ' An empty result still counts as success. Callers tell it apart through Eof, not
                 ' through the return value.

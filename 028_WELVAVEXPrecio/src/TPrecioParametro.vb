@@ -65,7 +65,7 @@ Public Class TPrecioParametro
 
             ' Emp_Id is the key. It is only filtered on and never set, so Modify cannot move a
             ' record to another company.
-            sql.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            sql.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
 
             If sql.Execute Then
                 Return True
@@ -91,7 +91,7 @@ Public Class TPrecioParametro
 
             sql.Table = "Precio_Parametro"
             ' Every row for this Emp_Id is deleted.
-            sql.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            sql.Where(New WELVAVEX.AccesoDatos.TField("Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
 
             If sql.Execute Then
                 Return True
@@ -121,7 +121,7 @@ Public Class TPrecioParametro
             sql.Selected(New WELVAVEX.AccesoDatos.TField("A", "Parametro_Porcentaje_Revision_Precio"))
 
             sql.From(New WELVAVEX.AccesoDatos.TFrom("Precio_Parametro", "A", True))
-            sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+            sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
 
             If sql.Open Then
 
@@ -172,7 +172,7 @@ Public Class TPrecioParametro
 
             sql.From(New WELVAVEX.AccesoDatos.TFrom("Precio_Parametro", "A", True))
             sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"),
-                            WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
+                            WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Param.Empresa))
 
 
             If sql.Open Then
@@ -221,7 +221,7 @@ Public Class TPrecioParametro
         ' example, a highest value of 4 gives 5.
         sql.Selected(New WELVAVEX.AccesoDatos.TMax(New WELVAVEX.AccesoDatos.TField("A", "Politica_Id"), "Maximo"))
         sql.From(New WELVAVEX.AccesoDatos.TFrom("Precio_Parametro", "A", True))
-        sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.opIgual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
+        sql.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
 
         If sql.Open() Then
 

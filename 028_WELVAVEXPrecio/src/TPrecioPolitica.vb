@@ -94,8 +94,8 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             cmd.SetValue("Politica_Fec_Actualizacion", New TValue(Now))
             cmd.SetValue("Politica_Usuario", New TValue(_Cols.Politica_Usuario))
 
-            cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-            cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+            cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+            cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
             If cmd.Execute Then
                 Return True
             Else
@@ -120,40 +120,40 @@ Public Class TPrecioPolitica : Inherits TManagerTable
         Try
             Dim cmd As New TDelete(_Transaccion.Conexion)
             cmd.Table = "Precio_Politica_X_Articulo"
-            cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-            cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+            cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+            cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
             If cmd.Execute Then
                 cmd.Table = "Precio_Politica_X_Articulo_Excepcion"
-                cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                 If cmd.Execute Then
                     cmd.Table = "Precio_Politica_X_Casa"
-                    cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                    cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                    cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                    cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                     If cmd.Execute Then
                         cmd.Table = "Precio_Politica_X_Sucursal"
-                        cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                        cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                        cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                        cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                         If cmd.Execute Then
                             cmd.Table = "Precio_Politica_X_Tipo_Articulo"
-                            cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                            cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                            cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                            cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                             If cmd.Execute Then
                                 cmd.Table = "Precio_Politica_X_Zona"
-                                cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                                cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                                cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                                cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                                 If cmd.Execute Then
                                     cmd.Clear
                                     cmd.Table = "Precio_Politica_x_Costo"
-                                    cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                                    cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                                    cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                                    cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                                     If cmd.Execute Then
                                         cmd.Clear
                                         ' The Precio_Politica row itself goes last, after every
                                         ' table that carries its Politica_Id.
                                         cmd.Table = "Precio_Politica"
-                                        cmd.Where(New TField("Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-                                        cmd.Where(New TField("Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+                                        cmd.Where(New TField("Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+                                        cmd.Where(New TField("Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
                                         If cmd.Execute Then
                                             Return True
                                         Else
@@ -212,8 +212,8 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             cmd.Selected(New TField("A", "Politica_Ult_Calculo"))
             cmd.From(New TFrom("Precio_Politica", "A", True))
 
-            cmd.Where(New TField("A", "Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
-            cmd.Where(New TField("A", "Politica_Id"), opEquivalente, New TValue(_Cols.Politica_Id))
+            cmd.Where(New TField("A", "Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
+            cmd.Where(New TField("A", "Politica_Id"), Igual, New TValue(_Cols.Politica_Id))
             If cmd.Open Then
                 If cmd.RowCount>0 Then
                     _Eof = False
@@ -250,12 +250,12 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             cmd.Selected(New TField("A", "Politica_Id", "Id"))
             cmd.Selected(New TField("A", "Politica_Nombre", "Nombre"))
             cmd.From(New TFrom("Precio_Politica", "A", True))
-            cmd.Where(New TField("A", "Emp_Id"), opEquivalente, New TValue(Param.Empresa))
+            cmd.Where(New TField("A", "Emp_Id"), Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro=TParam.Nombre Then
                 ' opContiene matches part of the name, not the whole name.
-                cmd.Where(New TField("Politica_Nombre"), opContiene, New TConjunto(Param.Nombre))
+                cmd.Where(New TField("Politica_Nombre"), Parecido, New TConjunto(Param.Nombre))
             Else If Param.TipoFiltro=TParam.Codigo Then
-                cmd.Where(New TField("A", "Politica_Id"), opEquivalente, New TValue(Param.Id))
+                cmd.Where(New TField("A", "Politica_Id"), Igual, New TValue(Param.Id))
             End If
             If cmd.Open Then
                 ' An empty result still returns True. Callers must check _Eof to tell "no
@@ -290,7 +290,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             ' with no policies. In that case the row holds DBNull.
             cmd.Selected(New TMax(New TField("A", "Politica_Orden"), "Orden"))
             cmd.From(New TFrom("Precio_Politica", "A", True))
-            cmd.Where(New TField("A", "Emp_Id"), opEquivalente, New TValue(Param.Empresa))
+            cmd.Where(New TField("A", "Emp_Id"), Igual, New TValue(Param.Empresa))
             If cmd.Open Then
                 _Eof = (cmd.RowCount<=0)
                 Clear()
@@ -321,9 +321,9 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             cmd.SpName = "Precio_Politica_Calculo_Job"
             ' Parameters are passed by position, so the order of these Param calls must match the
             ' procedure's parameter list.
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pSucursal), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pSucursal), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
             If cmd.Execute Then
                 If Not IsNothing(cmd.Data) Then
                     If k.Tables.Count = 0 Then
@@ -354,10 +354,10 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim k As New DataSet
             cmd.ResultData = False
             cmd.SpName = "Precio_Politica_Revisa"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pSucursal), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pManual), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pSucursal), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
+            cmd.Param(New TValue(pManual), TTipoParamSP.Input)
             If cmd.Execute Then
                 If Not IsNothing(cmd.Data) Then
                     If k.Tables.Count = 0 Then
@@ -388,9 +388,9 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim k As New DataSet
             cmd.ResultData = True
             cmd.SpName = "Precio_Politica_Listar"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pZona), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pSucursal), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pZona), TTipoParamSP.Input)
+            cmd.Param(New TValue(pSucursal), TTipoParamSP.Input)
             If cmd.Execute Then
                 If Not IsNothing(cmd.Data) Then
                     If k.Tables.Count = 0 Then
@@ -422,10 +422,10 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = False
             cmd.SpName = "Precio_Politica_Anterior"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pZona), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pSucursal), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pZona), TTipoParamSP.Input)
+            cmd.Param(New TValue(pSucursal), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -448,9 +448,9 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = True
             cmd.SpName = "Precio_Politica_Posicion"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPosicion), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPosicion), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -470,8 +470,8 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = False
             cmd.SpName = "Precio_Politica_Primero"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -491,8 +491,8 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = False
             cmd.SpName = "Precio_Politica_Ultimo"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -515,10 +515,10 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = False
             cmd.SpName = "Precio_Politica_Siguiente"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pZona), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pSucursal), TTipoParamSP.SP_IN)
-            cmd.Param(New TValue(pPolitica), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            cmd.Param(New TValue(pZona), TTipoParamSP.Input)
+            cmd.Param(New TValue(pSucursal), TTipoParamSP.Input)
+            cmd.Param(New TValue(pPolitica), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -541,7 +541,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
             Dim cmd As New TStoreProcedure(_Transaccion.Conexion)
             cmd.ResultData = False
             cmd.SpName = "Precio_Reordena_Politica"
-            cmd.Param(New TValue(pEmpresa), TTipoParamSP.SP_IN)
+            cmd.Param(New TValue(pEmpresa), TTipoParamSP.Input)
             If cmd.Execute Then
                 Valores = ""
             Else
@@ -593,7 +593,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
         cmd.Selected(New TMax(New TField("A", "Politica_Id"), "Maximo"))
         cmd.From(New TFrom("Precio_Politica", "A", True))
 
-        cmd.Where(New TField("A", "Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
+        cmd.Where(New TField("A", "Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
         If cmd.Open Then
             If IsDBNull(cmd.Data.Rows(0).Item("Maximo")) Then
                 GetNext_Identity = 1
@@ -612,7 +612,7 @@ Public Class TPrecioPolitica : Inherits TManagerTable
         cmd.Selected(New TMax(New TField("A", "Politica_Orden"), "Maximo"))
         cmd.From(New TFrom("Precio_Politica", "A", True))
 
-        cmd.Where(New TField("A", "Emp_Id"), opEquivalente, New TValue(_Cols.Emp_Id))
+        cmd.Where(New TField("A", "Emp_Id"), Igual, New TValue(_Cols.Emp_Id))
         If cmd.Open Then
             If IsDBNull(cmd.Data.Rows(0).Item("Maximo")) Then
                 GetNext_Orden= 1

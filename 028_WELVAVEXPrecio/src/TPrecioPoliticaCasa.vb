@@ -160,7 +160,7 @@ Public Class TPrecioPoliticaCasa
             ' With the code filter, Param.Nombre carries the set of house codes the listing is
             ' limited to.
             If Param.TipoFiltro = TParam.Codigo Then
-                SelectT.Where(New TField("Casa_Id"), Filtros.In, New TConjunto(Param.Nombre))
+                SelectT.Where(New TField("Casa_Id"), Filtros.En, New TConjunto(Param.Nombre))
             End If
 
             If SelectT.Open = True Then

@@ -81,9 +81,9 @@ Public Class TPrecioPoliticaZona
 
             insQuery.Table = "Precio_Politica_X_Zona"
             insQuery.SetValue("Zona_Id", New TValue(_Cols.Zona_Id))
-            insQuery.Where(New TField("Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
-            insQuery.Where(New TField("Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Politica_Id))
-            insQuery.Where(New TField("Zona_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Zona_Id))
+            insQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            insQuery.Where(New TField("Politica_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Politica_Id))
+            insQuery.Where(New TField("Zona_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_Id))
 
             If insQuery.Execute() Then
                 Return True
@@ -110,8 +110,8 @@ Public Class TPrecioPoliticaZona
             delQuery.Table = "Precio_Politica_X_Zona"
             ' Only company and policy are matched, so this deletes every zone link of the policy,
             ' not just the one in Zona_Id.
-            delQuery.Where(New TField("Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
-            delQuery.Where(New TField("Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Politica_Id))
+            delQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            delQuery.Where(New TField("Politica_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Politica_Id))
 
             If delQuery.Execute() Then
                 Return True
@@ -144,9 +144,9 @@ Public Class TPrecioPoliticaZona
 
             selQuery.From(New TFrom("Precio_Politica_X_Zona", "A", True))
 
-            selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
-            selQuery.Where(New TField("A", "Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Politica_Id))
-            selQuery.Where(New TField("A", "Zona_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Zona_Id))
+            selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            selQuery.Where(New TField("A", "Politica_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Politica_Id))
+            selQuery.Where(New TField("A", "Zona_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Zona_Id))
 
             If selQuery.Open() Then
                 If selQuery.RowCount > 0 Then
@@ -192,12 +192,12 @@ Public Class TPrecioPoliticaZona
 
             selQuery.From(New TFrom("Precio_Politica_X_Zona", "A", True))
 
-            selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(Param.Empresa))
-            selQuery.Where(New TField("A", "Politica_Id"), OperadoresFiltros.eOpIgual, New TValue(Param.Id))
+            selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            selQuery.Where(New TField("A", "Politica_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ' With a filter, Param.Nombre is used as the set of zone ids for an IN clause.
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.ConFiltro Then
 
-                selQuery.Where(New TField("Zona_Id"), OperadoresFiltros.eOpIN, New TConjunto(Param.Nombre))
+                selQuery.Where(New TField("Zona_Id"), OperadoresFiltros.En, New TConjunto(Param.Nombre))
 
             End If
 
@@ -260,7 +260,7 @@ Public Class TPrecioPoliticaZona
         selQuery.Selected(New TMax(New TField("A", "Politica_Id"), "Maximo"))
         selQuery.From(New TFrom("Precio_Politica_X_Zona", "A", True))
 
-        selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.eOpIgual, New TValue(_Cols.Emp_Id))
+        selQuery.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
 
         If selQuery.Open() Then
             ' MAX over no rows is NULL, so a company's first policy gets 1.

@@ -134,7 +134,7 @@ Public Class TPrecioTipoFormula
             q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any other filter type lists every formula type of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                q.Where(New TField("Precio_Tipo_Formula_Nombre"), OperadoresFiltros.Como, New TConjunto(Param.Nombre))
+                q.Where(New TField("Precio_Tipo_Formula_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Numero Then
                 q.Where(New TField("Precio_Tipo_Formula_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If

@@ -154,7 +154,7 @@ Public Class TTipoRedondeo
       mQuery.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
       ' Any other filter type lists every rule of the company.
       If Param.TipoFiltro = TParam.Nombre Then
-        mQuery.Where(New TField("Tipo_Redondeo_Nombre"), OperadoresFiltros.Igual_Que, New TConjunto(Param.Nombre))
+        mQuery.Where(New TField("Tipo_Redondeo_Nombre"), OperadoresFiltros.Igual, New TConjunto(Param.Nombre))
       ElseIf Param.TipoFiltro = TParam.Codigo Then
         mQuery.Where(New TField("Tipo_Redondeo_ID"), OperadoresFiltros.Igual, New TValue(Param.Id))
       End If
@@ -194,9 +194,9 @@ Public Class TTipoRedondeo
       mStoreProcedure.ResultData = True
       mStoreProcedure.SpName = "spPrecioRedondeoSelect"
       ' Parameters go in the order company, rule, value.
-      mStoreProcedure.Param(New TValue(pEmpresa), TTipoParamSP.ENTRADA)
-      mStoreProcedure.Param(New TValue(pTipo_Redondeo), TTipoParamSP.ENTRADA)
-      mStoreProcedure.Param(New TValue(pValor), TTipoParamSP.ENTRADA)
+      mStoreProcedure.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+      mStoreProcedure.Param(New TValue(pTipo_Redondeo), TTipoParamSP.Input)
+      mStoreProcedure.Param(New TValue(pValor), TTipoParamSP.Input)
 
 
       If mStoreProcedure.Execute Then

@@ -207,8 +207,8 @@ Public Class TPrecioArticuloImportacioncosto
             MySql.ResultData = True
             MySql.SpName = "Precio_Importacion_Costo"
 
-            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            MySql.Param(New TValue(pUsuario), TTipoParamSP.Entrada)            
+            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            MySql.Param(New TValue(pUsuario), TTipoParamSP.Input)            
 
             If MySql.Execute Then
                 MySql.Data.TableName = "Encabezado"
@@ -235,9 +235,9 @@ Public Class TPrecioArticuloImportacioncosto
             MySql.ResultData = False
             MySql.SpName = "Precio_Importacion_Costo_Autorizo"
 
-            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            MySql.Param(New TValue(pImportacion_id), TTipoParamSP.Entrada)
-            MySql.Param(New TValue(Articulo_Id), TTipoParamSP.Entrada)
+            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            MySql.Param(New TValue(pImportacion_id), TTipoParamSP.Input)
+            MySql.Param(New TValue(Articulo_Id), TTipoParamSP.Input)
 
             If MySql.Execute Then
                 If Not IsNothing(MySql.Data) Then
@@ -268,9 +268,9 @@ Public Class TPrecioArticuloImportacioncosto
             MySql.ResultData = False
             MySql.SpName = "Precio_Importacion_Costo_Rechazo"
 
-            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Entrada)
-            MySql.Param(New TValue(pImportacion_id), TTipoParamSP.Entrada)
-            MySql.Param(New TValue(Articulo_Id), TTipoParamSP.Entrada)
+            MySql.Param(New TValue(pEmpresa), TTipoParamSP.Input)
+            MySql.Param(New TValue(pImportacion_id), TTipoParamSP.Input)
+            MySql.Param(New TValue(Articulo_Id), TTipoParamSP.Input)
 
             If MySql.Execute Then
                 If Not IsNothing(MySql.Data) Then

@@ -48,17 +48,17 @@ Public Class TRepFact_UtilidadXMejorArt
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
 
             ' Filtro de Sucursales
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.in_, New TConjunto(Me._Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
 
             ' Filtro por fechas
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FechaInvertida), OperadoresFiltros.MayorIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
             ' Both date bounds are inclusive and are compared against the formatted text of
             ' Fecha_Id, so Fecha_Inicio and Fecha_Fin must be given in that same format.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FechaInvertida), OperadoresFiltros.MenorIgual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
 
-            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.in_, New TConjunto(Me._Param.Categorias))
+            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Categorias))
             ' Rows with a cost below 1, including zero cost, are left out of the ranking.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorIgual, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
 
 
             ' las condiciones para hacer que todo cuadre
@@ -159,11 +159,11 @@ Public Class TRepFact_UtilidadXPorNiveles
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
 
             ' Filtro de Sucursales
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.in_, New TConjunto(Me._Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
 
             ' Filtro por fechas
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FechaInvertida), OperadoresFiltros.MayorIgual, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FechaInvertida), OperadoresFiltros.MenorIgual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
 
             ' las condiciones para hacer que todo cuadre
             ' Nivel 1

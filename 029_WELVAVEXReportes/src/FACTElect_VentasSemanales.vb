@@ -137,12 +137,12 @@ Public Class TRepFact_VentasSemanales
 			.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 			.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(0))
 
-			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 			' Less than end date plus one day keeps the whole last day even when Fecha_Id carries
 			' a time.
 			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
-			.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Entre, New TConjunto(_Param.Sucursales))
+			.Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
 			.GroupBy("AxS", "Suc_Id")
 			' Equivalente_Id is used in the selected row, so it must be grouped as well.
@@ -220,18 +220,18 @@ Public Class TRepFact_VentasTotales
 
 			.Where(New TField("EVDA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 			' Less than end date plus one day keeps the whole last day.
 			.Where(New TField("EVDA", "Fecha_Id"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
 			.Where(New TField("A", "Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(0))
 
-			.Where(New TField("EVDA", "Articulo_Id"), OperadoresFiltros.NoEn, New TField("", "Select " + "Articulo_Id " +
+			.Where(New TField("EVDA", "Articulo_Id"), OperadoresFiltros.No_En, New TField("", "Select " + "Articulo_Id " +
 																						 "From dbo.Articulo " +
 																						 "Where Emp_Id = " & _Param.Empresa & " And " +
 																						 "Articulo_Servicio_Externo = 1"))
 
-			.Where(New TField("S", "Suc_Id"), OperadoresFiltros.Entre, New TConjunto(_Param.Sucursales))
+			.Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
 			.GroupBy("S", "Suc_Id") ' En GroupBy no es necesario indicar el Alias antes del nombre de la Tabla o Campo
 			.GroupBy("S", "Suc_Nombre")

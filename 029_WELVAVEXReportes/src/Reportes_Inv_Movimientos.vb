@@ -28,8 +28,8 @@ Public Class TRepInv_MovimientosTraslados
                 Tipo.AddWhen(New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Salidas), New TValue("Salida"))
 
                 Dim Cantidad_Det As New TCase(New TField("T", "Tipo_Tipo_Movimiento"), Nothing, "Detalle_Cantidad")
-                Cantidad_Det.AddWhen(New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Entradas), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicacion, New TValue(1)))
-                Cantidad_Det.AddWhen(New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Salidas), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicacion, New TValue(-1)))
+                Cantidad_Det.AddWhen(New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Entradas), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TValue(1)))
+                Cantidad_Det.AddWhen(New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Salidas), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TValue(-1)))
 
                 .Selected(Tipo)  'CLASIFICACION DEM MOVIMIENTO
                 .Selected(New TField("E", "Suc_ID", "Suc_ID"))     'CODIGO DE LA SUCURSAL 
@@ -73,12 +73,12 @@ Public Class TRepInv_MovimientosTraslados
                 ' range.
                 If _Param.EsEntrada Then 'PARA EL TIPO DE MOVIMIENTO DE ENTRADA
                     .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.Formato103), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.Formato103), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Else 'PARA EL TIPO DE MOVIMIENTO DE SALIDA.
                     .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.Formato103), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.Formato103), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 End If
 
                 ' Or evaluates both sides, and comparing Nothing with "" is True in VB, so a
@@ -88,7 +88,7 @@ Public Class TRepInv_MovimientosTraslados
                     ' to the sending warehouse.
                     .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Bodega))
                 Else
-                    .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.IN_, New TConjunto(_Param.Bodegas))
+                    .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
                 End If
 
                 'Filtros de Detalle
@@ -153,17 +153,17 @@ Public Class TRepInv_MovimientosTraslados
                 .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
                 If _Param.EsEntrada Then 'PARA EL TIPO DE MOVIMIENTO DE ENTRADA
                     .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.Formato103), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.Formato103), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Else 'PARA EL TIPO DE MOVIMIENTO DE SALIDA.
                     .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.Formato103), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.Formato103), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 End If
                 If IsNothing(_Param.Bodegas) Or _Param.Bodegas = "" Then
                     .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Bodega))
                 Else
-                    .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.IN_, New TConjunto(_Param.Bodegas))
+                    .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
                 End If
                 'Filtro de Tipo de Movimiento
                 .Where(New TField("T", "Tipo_Tipo_Movimiento"), OperadoresFiltros.Igual, New TValue(Tipo_Mov_Clasificacion.Tipo_Mov_Clasificacion_Traslados))

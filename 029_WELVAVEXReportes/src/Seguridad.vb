@@ -38,8 +38,8 @@ Public Class TRepSeg_BitacoraGeneral
 
             ' Both bounds are inclusive. The column is turned into ddsMMsyyyy text, so
             ' Fecha_Inicio and Fecha_Fin must use that same format.
-            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddsMMsyyyy), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddsMMsyyyy), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' This is an inner join, so log entries whose user has no Seg_Usuario row are
             ' dropped.
             .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
@@ -91,8 +91,8 @@ Public Class TRepSeg_BitacoraXOpcion
                 .Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Param.Menu_Id))
                 .Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Param.Opcion_id))
 
-                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddsMMsyyyy), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddsMMsyyyy), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
                 .OrdenBy("A", "Bitacora_fecha_validacion", TipoOrden.Ascendente)

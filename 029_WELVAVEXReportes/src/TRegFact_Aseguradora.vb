@@ -15,7 +15,7 @@ Public Class TRegFact_Aseguradora
         Dim q1 As New TQuery(_Transaccion.Conexion), q2 As New TQuery(_Transaccion.Conexion)
         ' Both this join and j2 use the alias TE, each inside its own subquery; the date
         ' filters below refer to TE.Factura_Fecha, so the alias must stay TE in both.
-        Dim j1 As New TJoin(TTipoJoin.LeftJoin, "Ticket_Encabezado", "TE", True)
+        Dim j1 As New TJoin(TTipoJoin.Left, "Ticket_Encabezado", "TE", True)
         With j1
             .Where(New TField("TDA", "Emp_Id"), OperadoresFiltros.Igual, New TField("TE", "Emp_Id"))
             .Where(New TField("TDA", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TE", "TipoDoc_Id"))
@@ -24,7 +24,7 @@ Public Class TRegFact_Aseguradora
             .Where(New TField("TDA", "Factura_Id"), OperadoresFiltros.Igual, New TField("TE", "Factura_Id"))
         End With
 
-        Dim j2 As New TJoin(TTipoJoin.LeftJoin, "Factura_Encabezado", "TE", True)
+        Dim j2 As New TJoin(TTipoJoin.Left, "Factura_Encabezado", "TE", True)
         With j2
             .Where(New TField("TDA", "Emp_Id"), OperadoresFiltros.Igual, New TField("TE", "Emp_Id"))
             .Where(New TField("TDA", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TE", "TipoDoc_Id"))
@@ -33,13 +33,13 @@ Public Class TRegFact_Aseguradora
             .Where(New TField("TDA", "Factura_Id"), OperadoresFiltros.Igual, New TField("TE", "Factura_Id"))
         End With
 
-        Dim j3 As New TJoin(TTipoJoin.LeftJoin, "Sucursal", "A", True)
+        Dim j3 As New TJoin(TTipoJoin.Left, "Sucursal", "A", True)
         With j3
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
         End With
 
-        Dim j4 As New TJoin(TTipoJoin.LeftJoin, "Aseguradora", "ASE", True)
+        Dim j4 As New TJoin(TTipoJoin.Left, "Aseguradora", "ASE", True)
         With j4
             .Where(New TField("TMP", "Aseguradora_Id"), OperadoresFiltros.Igual, New TField("ASE", "Aseguradora_Id"))
         End With
@@ -47,7 +47,7 @@ Public Class TRegFact_Aseguradora
         ' Inner join: a row is dropped when no holder matches its policy and certificate with
         ' Parentesco_Id 1 and Afiliado_Activo 1, so details without such a holder never reach
         ' the report.
-        Dim j5 As New TJoin(TTipoJoin.InnerJoin, "Aseguradora_Poliza_Afiliado", "APA", True)
+        Dim j5 As New TJoin(TTipoJoin.Inner, "Aseguradora_Poliza_Afiliado", "APA", True)
         With j5
             .Where(New TField("TMP", "Aseguradora_Poliza_Id"), OperadoresFiltros.Igual, New TField("APA", "Aseguradora_Poliza_Id"))
             .Where(New TField("TMP", "Afiliado_Numero_Certificado"), OperadoresFiltros.Igual, New TField("APA", "Afiliado_Numero_Certificado"))
@@ -89,10 +89,10 @@ Public Class TRegFact_Aseguradora
             .From(New TFrom("Ticket_Detalle_Aseguradora", "TDA", True))
             .From(j1)
             .Where(New TField("TDA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("TDA", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("TDA", "Aseguradora_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Aseguradoras))
+            .Where(New TField("TDA", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("TDA", "Aseguradora_Id"), OperadoresFiltros.En, New TConjunto(_Param.Aseguradoras))
             ' Style 112 turns the date into yyyymmdd, which drops the time of day.
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.IgualOMayor, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end bound is Fecha_Fin plus one day with a strict less-than, so the whole
             ' end day is included. For example, Fecha_Fin on the 31st keeps invoices dated
             ' before the 1st of the next month.
@@ -132,9 +132,9 @@ Public Class TRegFact_Aseguradora
             .From(New TFrom("Factura_Detalle_Aseguradora", "TDA", True))
             .From(j2)
             .Where(New TField("TDA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("TDA", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("TDA", "Aseguradora_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Aseguradoras))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.IgualOMayor, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("TDA", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("TDA", "Aseguradora_Id"), OperadoresFiltros.En, New TConjunto(_Param.Aseguradoras))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
         End With

@@ -12,7 +12,7 @@ Public Class TRegFact_ComisionXVendedor
 
     Protected Overrides Sub Generar_Query()
         ' Computed column Monto is Comision_CantArticulo divided by Comision_Monto.
-        Dim op As New TExpOperation(New TField("B", "Comision_CantArticulo", "Cantidad"), OperacionExp.Dividir, New TField("B", "Comision_Monto", "Monto"), "Monto")
+        Dim op As New TExpOperation(New TField("B", "Comision_CantArticulo", "Cantidad"), OperacionExp.Div, New TField("B", "Comision_Monto", "Monto"), "Monto")
 
         With Me._Query
             .Selected(New TField("B", "Emp_Id"))
@@ -31,14 +31,14 @@ Public Class TRegFact_ComisionXVendedor
 
             ' Se completa la consulta
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Dates are compared as yyyyMMdd strings, which sort in the same order as the dates
             ' they encode.
             .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MayorOIgual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd")))
             .Where(New TDateTOString(New TField("B", "Comision_Fecha")), OperadoresFiltros.MenorOIgual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd")))
 
-            .Where(New TField("B", "Vendedor_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Vendedores))
-            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.MayorQue, New TValue("''"))
+            .Where(New TField("B", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
+            .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Mayor, New TValue("''"))
             ' Article and salesperson rows are matched on the company as well as their id.
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))

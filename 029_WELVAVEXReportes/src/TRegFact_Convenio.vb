@@ -69,7 +69,7 @@ Public Class TRegFact_Convenio
 
         ' This is a left join, so a document still appears when no affiliate row has Parentesco_Id
         ' 1 and Afiliado_Activo 1 for that card. Its beneficiary name then comes out empty.
-        lJoinAfiliado = New TJoin(TTipoJoin.LEFT_OUTER, "Convenio_Afiliado", "APA", True)
+        lJoinAfiliado = New TJoin(TTipoJoin.Left, "Convenio_Afiliado", "APA", True)
         With lJoinAfiliado
             .Where(New TField("TMP", "Convenio_Id"), OperadoresFiltros.Igual, New TField("APA", "Convenio_Id"))
             .Where(New TField("TMP", "Afiliado_Numero_Carne"), OperadoresFiltros.Igual, New TField("APA", "Afiliado_Numero_Carne"))
@@ -88,7 +88,7 @@ Public Class TRegFact_Convenio
         lCase2 = New TCase(Nothing, New TValue(0), "Valor_Pagar")
         ' The amount payable adds the financed amount to the financial discount rounded to 2
         ' decimals. For example, 150.00 + ROUND(12.345, 2) = 162.35.
-        lCase2.AddWhen(New TField("TMP", "Convenio_Monto_CoPago"), OperadoresFiltros.MayorQue, New TValue(0),
+        lCase2.AddWhen(New TField("TMP", "Convenio_Monto_CoPago"), OperadoresFiltros.Mayor, New TValue(0),
                        New TExpOperation(New TField("TMP", "Convenio_Monto_CoPago"), OperacionExp.Suma, New TRound(New TField("TMP", "Monto_Desc_Financiero"), 2, 0)))
 
         With lQry1
@@ -121,12 +121,12 @@ Public Class TRegFact_Convenio
             ' Company, branch set and agreement set all filter on the agreement line, not on the
             ' header.
             .Where(New TField("TDC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("TDC", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("TDC", "Convenio_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Convenios))
+            .Where(New TField("TDC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("TDC", "Convenio_Id"), OperadoresFiltros.En, New TConjunto(_Param.Convenios))
             ' Style 112 renders the date as yyyymmdd text, so the time of day plays no part in the
             ' range test.
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -156,10 +156,10 @@ Public Class TRegFact_Convenio
             .From(lJoinFac_Enc_Ticket_Det_Conv)
             .From(lJoinFac_Det)
             .Where(New TField("TDC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("TDC", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("TDC", "Convenio_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Convenios))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("TDC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("TDC", "Convenio_Id"), OperadoresFiltros.En, New TConjunto(_Param.Convenios))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         ' The union takes tickets first, then invoices. Both queries must keep the same column

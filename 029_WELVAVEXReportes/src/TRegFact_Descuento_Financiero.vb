@@ -30,7 +30,7 @@ Public Class TRegFact_Descuento_Financiero
 		' Referencia format in the detailed report.
 		Dim Ceros = CInt(PE.ParametroValor(_Param.Empresa, "Formato_Pais"))
 
-		Dim J As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Ticket_Detalle", "TD", True)
+		Dim J As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Ticket_Detalle", "TD", True)
 		With J
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TD", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "TipoDoc_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TD", "TipoDoc_Id"))
@@ -43,7 +43,7 @@ Public Class TRegFact_Descuento_Financiero
 		' This inner join is limited to Descuento_Origen 6. A ticket line appears only if it has a
 		' discount row with that origin for the same document and article. If several such rows
 		' exist for one line, the line is repeated once per row and its amounts are counted again.
-		Dim JTDD As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Ticket_Detalle_Descuento", "TDD", True)
+		Dim JTDD As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Ticket_Detalle_Descuento", "TDD", True)
 		With JTDD
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TDD", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "TipoDoc_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TDD", "TipoDoc_Id"))
@@ -57,7 +57,7 @@ Public Class TRegFact_Descuento_Financiero
 
 		' These joins reuse the aliases TE, TD and TDD from the ticket joins. That lets the same
 		' FExp expressions and cases be selected against invoices without change.
-		Dim JF As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Factura_Detalle", "TD", True)
+		Dim JF As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Factura_Detalle", "TD", True)
 		With JF
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TD", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "TipoDoc_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TD", "TipoDoc_Id"))
@@ -66,7 +66,7 @@ Public Class TRegFact_Descuento_Financiero
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Factura_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TD", "Factura_Id"))
 		End With
 
-		Dim JFDD As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Factura_Detalle_Descuento", "TDD", True)
+		Dim JFDD As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Factura_Detalle_Descuento", "TDD", True)
 		With JFDD
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TDD", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "TipoDoc_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TDD", "TipoDoc_Id"))
@@ -78,7 +78,7 @@ Public Class TRegFact_Descuento_Financiero
 		End With
 		' The same JA join is added to both inner queries. This is what lets Case_Fundacion read
 		' A.Articulo_Fundacion before the union.
-		Dim JA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Articulo", "A", True)
+		Dim JA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Articulo", "A", True)
 		With JA
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TD", "Articulo_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
@@ -86,19 +86,19 @@ Public Class TRegFact_Descuento_Financiero
 
 		' From here on, the joins hang off TMP, the alias of the union. They can be used only in
 		' the outer query built from _Union.
-		Dim JSU As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Sucursal", "S", True)
+		Dim JSU As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Sucursal", "S", True)
 		With JSU
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Suc_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"))
 		End With
 
-		Dim JZ As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Zona", "Z", True)
+		Dim JZ As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Zona", "Z", True)
 		With JZ
 			.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("Z", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("S", "Zona_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("Z", "Zona_Id"))
 		End With
 
-		Dim JN As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Nivel3", "N", True)
+		Dim JN As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Nivel3", "N", True)
 		With JN
 			.Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("N", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("S", "Nivel1_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("N", "Nivel1_Id"))
@@ -106,13 +106,13 @@ Public Class TRegFact_Descuento_Financiero
 			.Where(New WELVAVEX.AccesoDatos.TField("S", "Nivel3_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("N", "Nivel3_Id"))
 		End With
 
-		Dim JC As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Cliente", "C", True)
+		Dim JC As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Cliente", "C", True)
 		With JC
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Cliente_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("C", "Cliente_Id"))
 		End With
 
-		Dim JTC As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Tipo_Cliente", "TC", True)
+		Dim JTC As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Tipo_Cliente", "TC", True)
 		With JTC
 			.Where(New WELVAVEX.AccesoDatos.TField("C", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TC", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("C", "Tipo_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"))
@@ -120,38 +120,38 @@ Public Class TRegFact_Descuento_Financiero
 
 		' This reuses alias A for the outer query. JDep, JCasa, JM, JCA, JSCA, JSUB and the SCA2
 		' to SCA4 joins all reference A, so JA2 has to be added before any of them.
-		Dim JA2 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Articulo", "A", True)
+		Dim JA2 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Articulo", "A", True)
 		With JA2
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Articulo_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_Id"))
 		End With
 
 
-		Dim JDep As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Departamento", "D", True)
+		Dim JDep As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Departamento", "D", True)
 		With JDep
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("D", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Depto_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"))
 		End With
 
-		Dim JCasa As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Casa", "CS", True)
+		Dim JCasa As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Casa", "CS", True)
 		With JCasa
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("CS", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Casa_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"))
 		End With
 
-		Dim JM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Marca", "M", True)
+		Dim JM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Marca", "M", True)
 		With JM
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("M", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Marca_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("M", "Marca_Id"))
 		End With
 
-		Dim JCA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Categoria_Articulo", "CA", True)
+		Dim JCA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Categoria_Articulo", "CA", True)
 		With JCA
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("CA", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("CA", "Categoria_Id"))
 		End With
 
-		Dim JSCA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "SubCategoria_Articulo", "SCA", True)
+		Dim JSCA As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "SubCategoria_Articulo", "SCA", True)
 		With JSCA
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA", "Categoria_Id"))
@@ -161,21 +161,21 @@ Public Class TRegFact_Descuento_Financiero
 		' Subcategorias is placed inside a SQL literal, and doubling its single quotes keeps the
 		' value inside that literal. The function's Emp_ID and Suc_ID columns are matched against
 		' the article's Categoria_Id and SubCategoria_Id.
-		Dim JSUB As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "FN_Tabla_Sucursal('" & Replace(_Param.Subcategorias, "'", "''") & "')", "SUB", False)
+		Dim JSUB As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "FN_Tabla_Sucursal('" & Replace(_Param.Subcategorias, "'", "''") & "')", "SUB", False)
 		With JSUB
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SUB", "Emp_ID"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "SubCategoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SUB", "Suc_ID"))
 		End With
 
 		' The cashier is matched by Usuario_Id alone, with no company column.
-		Dim JSU1 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right_Join, "Seg_Usuario", "SU", True)
+		Dim JSU1 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Right, "Seg_Usuario", "SU", True)
 		With JSU1
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Usuario_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SU", "Usuario_Id"))
 		End With
 
 		' SCA2, SCA3 and SCA4 are joined only when SubNivelesCategoria exceeds 2, 3 and 4
 		' respectively.
-		Dim JSCA2 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "SubCategoria2_Articulo", "SCA2", True)
+		Dim JSCA2 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "SubCategoria2_Articulo", "SCA2", True)
 		With JSCA2
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA2", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA2", "Categoria_Id"))
@@ -183,7 +183,7 @@ Public Class TRegFact_Descuento_Financiero
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "SubCategoria2_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA2", "SubCategoria2_Id"))
 		End With
 
-		Dim JSCA3 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "SubCategoria3_Articulo", "SCA3", True)
+		Dim JSCA3 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "SubCategoria3_Articulo", "SCA3", True)
 		With JSCA3
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA3", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA3", "Categoria_Id"))
@@ -192,7 +192,7 @@ Public Class TRegFact_Descuento_Financiero
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "SubCategoria3_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA3", "SubCategoria3_Id"))
 		End With
 
-		Dim JSCA4 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "SubCategoria4_Articulo", "SCA4", True)
+		Dim JSCA4 As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "SubCategoria4_Articulo", "SCA4", True)
 		With JSCA4
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA4", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("SCA4", "Categoria_Id"))
@@ -204,19 +204,19 @@ Public Class TRegFact_Descuento_Financiero
 
 		' Both monedero joins are left joins. In the detailed report, a line without a matching
 		' card or plan row is still listed with an empty plan.
-		Dim JT As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "Monedero_Tarjetas", "MT", True)
+		Dim JT As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Monedero_Tarjetas", "MT", True)
 		With JT
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MT", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "MonederoTarj_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MT", "MonederoTarj_Id"))
 		End With
 
-		Dim JMM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left_Join, "Monedero_Plan", "MP", True)
+		Dim JMM As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Left, "Monedero_Plan", "MP", True)
 		With JMM
 			.Where(New WELVAVEX.AccesoDatos.TField("MT", "Emp_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MP", "Emp_Id"))
 			.Where(New WELVAVEX.AccesoDatos.TField("MT", "Monedero_id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MP", "Monedero_Id"))
 		End With
 
-		Dim JMarca_Comercial As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner_Join, "Marca_Comercial", "MC", True)
+		Dim JMarca_Comercial As TJoin = New WELVAVEX.AccesoDatos.TJoin(WELVAVEX.AccesoDatos.TTipoJoin.Inner, "Marca_Comercial", "MC", True)
 		With JMarca_Comercial
 			.Where(New WELVAVEX.AccesoDatos.TField("TMP", "Marca_Comercial_Id"), OperadoresFiltros.igual, New WELVAVEX.AccesoDatos.TField("MC", "Marca_Comercial_Id"))
 		End With
@@ -241,21 +241,21 @@ Public Class TRegFact_Descuento_Financiero
 		' 25 + 20 = 70. The amount in FExp12 is taken out of Descuento and added back into
 		' Venta_Neta and Ganancia_Neta. That is why Venta_Neta minus Costo_Total still equals
 		' Ganancia_Neta (190 - 120 = 70).
-		FExp1 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), "Venta_Bruta")
-		FExp2 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Descuento_Monto"))
-		FExp3 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), WELVAVEX.AccesoDatos.OperacionExp.Resta, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Descuento_Monto")))
-		FExp4 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Costo_Unitario"), "Costo_Total")
+		FExp1 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), "Venta_Bruta")
+		FExp2 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Descuento_Monto"))
+		FExp3 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), WELVAVEX.AccesoDatos.OperacionExp.Resta, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Descuento_Monto")))
+		FExp4 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Costo_Unitario"), "Costo_Total")
 		FExp5 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), WELVAVEX.AccesoDatos.OperacionExp.Resta, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Descuento_Monto"))
 		FExp6 = New WELVAVEX.AccesoDatos.TExpOperation(FExp5, WELVAVEX.AccesoDatos.OperacionExp.Resta, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Costo_Unitario"))
 
-		FExp7 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, FExp6)
+		FExp7 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, FExp6)
 		' Desc_Financiero adds the two stored amounts without multiplying by Cantidad.
 		' Desc_Monedero on the next line is scaled by Cantidad.
 		FExp8 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Desc_Financiero_Monto"), WELVAVEX.AccesoDatos.OperacionExp.Suma, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Comision_Adm_Seguro"), "Desc_Financiero")
-		FExp9 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_AcumMonedero"), "Desc_Monedero")
-		FExp10 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TDD", "Descuento_Porcentaje"), WELVAVEX.AccesoDatos.OperacionExp.Division, New TValue(100))
-		FExp11 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, FExp10)
-		FExp12 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Multiplicacion, FExp11)
+		FExp9 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, New WELVAVEX.AccesoDatos.TField("TD", "Detalle_AcumMonedero"), "Desc_Monedero")
+		FExp10 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TDD", "Descuento_Porcentaje"), WELVAVEX.AccesoDatos.OperacionExp.Div, New TValue(100))
+		FExp11 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Precio_Unitario"), WELVAVEX.AccesoDatos.OperacionExp.Mult, FExp10)
+		FExp12 = New WELVAVEX.AccesoDatos.TExpOperation(New WELVAVEX.AccesoDatos.TField("TD", "Detalle_Cantidad"), WELVAVEX.AccesoDatos.OperacionExp.Mult, FExp11)
 		' TIsNull turns a null FExp12 into 0. When that happens, Descuento falls back to the full
 		' Cantidad times Detalle_Descuento_Monto instead of becoming null.
 		FExp13 = New WELVAVEX.AccesoDatos.TExpOperation(FExp2, WELVAVEX.AccesoDatos.OperacionExp.Resta, New WELVAVEX.AccesoDatos.TIsNull(FExp12, New WELVAVEX.AccesoDatos.TValue(0)), "Descuento")
@@ -319,11 +319,11 @@ Public Class TRegFact_Descuento_Financiero
 			.From(JTDD)
 			.From(JA)
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New TValue(_Param.Empresa))
-			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
 			' Factura_Fecha is cut to its date in style 112 (yyyymmdd) before comparing. The upper
 			' bound is the day after Fecha_Fin with a strict less-than, so every sale on the last
 			' day of the range is kept whatever its time.
-			.Where(New WELVAVEX.AccesoDatos.TField("Convert(Varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorIgual, New TValue(_Param.Fecha_Inicio))
+			.Where(New WELVAVEX.AccesoDatos.TField("Convert(Varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 			.Where(New WELVAVEX.AccesoDatos.TField("Convert(Varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
 		End With
@@ -360,8 +360,8 @@ Public Class TRegFact_Descuento_Financiero
 			.From(JFDD)
 			.From(JA)
 			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.igual, New TValue(_Param.Empresa))
-			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
-			.Where(New WELVAVEX.AccesoDatos.TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.mayorIgual, New TValue(_Param.Fecha_Inicio))
+			.Where(New WELVAVEX.AccesoDatos.TField("TE", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+			.Where(New WELVAVEX.AccesoDatos.TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 			.Where(New WELVAVEX.AccesoDatos.TField("Convert(varchar(10), TE.Factura_Fecha, 112)"), WELVAVEX.AccesoDatos.OperadoresFiltros.menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 		End With
 
@@ -501,16 +501,16 @@ Public Class TRegFact_Descuento_Financiero
 				If P.Param.Utiliza_Marcas_Comerciales Then
 					.From(JMarca_Comercial)
 				End If
-				.Where(New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.TiposDeCliente))
-				.Where(New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Departamentos))
+				.Where(New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.TiposDeCliente))
+				.Where(New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Departamentos))
 				' An empty or missing Casas list means no house filter. The customer-type and
 				' department filters are always added.
 				If Not String.IsNullOrEmpty(_Param.Casas) Then
-					.Where(New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Casas))
+					.Where(New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Casas))
 				End If
 				' The document-type filter is applied in the outer query after the union, so it
 				' covers tickets and invoices alike.
-				.Where(New WELVAVEX.AccesoDatos.TField("TMP", "TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto("1,3,4,5"))
+				.Where(New WELVAVEX.AccesoDatos.TField("TMP", "TipoDoc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto("1,3,4,5"))
 
 				.OrdenBy(New WELVAVEX.AccesoDatos.TField("TMP", "Suc_Id"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
 				.OrdenBy(New WELVAVEX.AccesoDatos.TField("TMP", "Articulo_Id"), WELVAVEX.AccesoDatos.TipoOrden.Ascendente)
@@ -570,12 +570,12 @@ Public Class TRegFact_Descuento_Financiero
 				If P.Param.Utiliza_Marcas_Comerciales Then
 					.From(JMarca_Comercial)
 				End If
-				.Where(New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.TiposDeCliente))
-				.Where(New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Departamentos))
+				.Where(New WELVAVEX.AccesoDatos.TField("TC", "Tipo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.TiposDeCliente))
+				.Where(New WELVAVEX.AccesoDatos.TField("D", "Depto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Departamentos))
 				If Not String.IsNullOrEmpty(_Param.Casas) Then
-					.Where(New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Casas))
+					.Where(New WELVAVEX.AccesoDatos.TField("CS", "Casa_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Casas))
 				End If
-				.Where(New WELVAVEX.AccesoDatos.TField("TMP", "TipoDoc_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto("1,3,4,5"))
+				.Where(New WELVAVEX.AccesoDatos.TField("TMP", "TipoDoc_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto("1,3,4,5"))
 
 				' Every non-aggregated column in the select list must appear here. TipoDoc_Id is
 				' grouped because Case_nombre_TipoDoc is computed from it.

@@ -46,9 +46,9 @@ Public Class TRegFact_DevolucionesconSaldos
 
             .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Param.Empresa))
             ' Only returns whose TipoDoc_Id is 3 or 5 are listed.
-            .Where(New AccesoDatos.TField("A", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.Any, New AccesoDatos.TConjunto("3,5"))
-            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Any, New AccesoDatos.TConjunto(_Param.Sucursales))
-            .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.Mayor_Igual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New AccesoDatos.TField("A", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto("3,5"))
+            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
             ' The bound is one day past Fecha_Fin and compared with <, so a return dated
             ' exactly midnight of that next day is left out.
             .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.Menor, New AccesoDatos.TValue(_Param.Fecha_Fin.AddDays(1)))
@@ -93,9 +93,9 @@ Public Class TRegFact_DevolucionesconSaldos
             .From(New AccesoDatos.TFrom("Sucursal", "C", True))
 
             .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Param.Empresa))
-            .Where(New AccesoDatos.TField("A", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.Any, New AccesoDatos.TConjunto("3,5"))
-            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Any, New AccesoDatos.TConjunto(_Param.Sucursales))
-            .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.Mayor_Igual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New AccesoDatos.TField("A", "TipoDoc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto("3,5"))
+            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
             .Where(New AccesoDatos.TField("A", "Devolucion_Fecha"), AccesoDatos.OperadoresFiltros.Menor, New AccesoDatos.TValue(_Param.Fecha_Fin.AddDays(1)))
             .Where(New AccesoDatos.TField("A", "Devolucion_Saldo"), AccesoDatos.OperadoresFiltros.Mayor, New AccesoDatos.TValue(0))
 

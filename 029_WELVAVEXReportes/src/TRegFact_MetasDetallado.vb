@@ -18,10 +18,10 @@ Public Class TRegFact_MetasDetallado
         With _Store_Procedure
             .ResultData = True
             .SpName = "Rep_Fact_Metas_X_Sucursal"
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)                      '@Emp_Id int
-            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)          '@Suc_Filtro VARCHAR(MAX)
-            .Param(New TValue(_Param.Periodo), TTipoParamSP.Entrada)                      '@Periodo int
-            .Param(New TValue("D"), TTipoParamSP.Entrada)                                 '@TipoR VARCHAR(1)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)                      '@Emp_Id int
+            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)          '@Suc_Filtro VARCHAR(MAX)
+            .Param(New TValue(_Param.Periodo), TTipoParamSP.Input)                      '@Periodo int
+            .Param(New TValue("D"), TTipoParamSP.Input)                                 '@TipoR VARCHAR(1)
         End With
     End Sub
 

@@ -18,15 +18,15 @@ Public Class TRegFact_VentasMensualesDetallado
         '****************************************************************************************************
         '* Consulta
         '****************************************************************************************************
-        Dim JDetFacturas As New TJoin(TTipoJoin.JLeft, "Factura_Detalle", "B", True)
+        Dim JDetFacturas As New TJoin(TTipoJoin.Left, "Factura_Detalle", "B", True)
         ' Header and detail match on the full five-part key; dropping any part would pair lines
         ' with documents from another branch, register or document type.
         With JDetFacturas
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("B", "TipoDoc_id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TField("B", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
         End With
 
         Dim Sql1 As New TQuery(_Transaccion.Conexion)
@@ -55,23 +55,23 @@ Public Class TRegFact_VentasMensualesDetallado
             .From(JDetFacturas)
             ' An empty branch list leaves out the branch filter, so every branch of the company is
             ' included.
-            If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' One day is added to the end date, compared with <, so rows timed after midnight on the
             ' last day still fall inside the range and none of the next day does.
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         ' Ticket details use the same key column names as invoice details, so both joins are built
         ' alike.
-        Dim JDetTickets As New TJoin(TTipoJoin.JLeft, "Ticket_Detalle", "B", True)
+        Dim JDetTickets As New TJoin(TTipoJoin.Left, "Ticket_Detalle", "B", True)
         With JDetTickets
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("B", "TipoDoc_id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TField("B", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
         End With
 
         Dim Sql2 As New TQuery(_Transaccion.Conexion)
@@ -96,10 +96,10 @@ Public Class TRegFact_VentasMensualesDetallado
 
             .From(New TFrom("Ticket_Encabezado", "A", True))
             .From(JDetTickets)
-            If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            If _Param.Sucursales <> "" Then .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         Dim Union As New TUnion(_Transaccion.Conexion)
@@ -124,32 +124,32 @@ Public Class TRegFact_VentasMensualesDetallado
         Dim ColCasePreFrac As New TCase(New TIsNull(New TField("D", "Articulo_Codigo_Padre"), New TValue("")), New TIsNull(New TField("F", "Detalle_Precio_Unitario"), New TValue("")), "'Precio Fracciones'")
         ColCasePreFrac.AddWhen(New TValue(""), New TValue(0))
 
-        Dim JSucursal As New TJoin(TTipoJoin.JLeft, "Sucursal", "C", True)
+        Dim JSucursal As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
         With JSucursal
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            .Where(New TField("F", "Suc_Id"), OperadoresFiltros._Igual, New TField("C", "Suc_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         End With
 
-        Dim JArticulo As New TJoin(TTipoJoin.JLeft, "Articulo", "D", True)
+        Dim JArticulo As New TJoin(TTipoJoin.Left, "Articulo", "D", True)
         With JArticulo
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            .Where(New TField("F", "Articulo_Id"), OperadoresFiltros._Igual, New TField("D", "Articulo_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
         End With
 
         ' Inner join drops any line whose cashier has no matching user record.
-        Dim JUsuario As New TJoin(TTipoJoin.JInner, "Seg_Usuario", "E", True)
+        Dim JUsuario As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "E", True)
         With JUsuario
-            .Where(New TField("F", "Usuario_Id"), OperadoresFiltros._Igual, New TField("E", "Usuario_Id"))
+            .Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
         End With
 
         ' The discount amount is taken per unit, e.g. 3 × (10.00 − 1.50) = 25.50.
         Dim ColSubtotalNeto As New TExpOperation(New TField("F", "Detalle_Cantidad"),
-                                                 OperacionExp.Multiplicacion,
+                                                 OperacionExp.Mult,
                                                  New TExpOperation(New TField("F", "Detalle_Precio_Unitario"),
                                                             OperacionExp.Resta,
                                                             New TField("F", "Detalle_Descuento_Monto")))
         Dim ColSubtotalBruto As New TExpOperation(New TField("Detalle_Total"),
-                        OperacionExp.Multiplicacion, New TField("Detalle_Cantidad"))
+                        OperacionExp.Mult, New TField("Detalle_Cantidad"))
 
         '****************************************************************************************************
         '* Consulta

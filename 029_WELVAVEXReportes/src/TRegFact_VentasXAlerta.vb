@@ -38,77 +38,77 @@ Public Class TRegFact_VentasXAlerta
         vCaseArticulo_Principal.AddWhen(New TField("A", "Articulo_Codigo_Principal"), New TField("A", "Articulo_Id"))
 
         ' Inner join, so a product without a matching house row is dropped from the report.
-        Dim vJoinCasa As New TJoin(TTipoJoin.InnerJoin, "Casa", "B", True)
+        Dim vJoinCasa As New TJoin(TTipoJoin.Inner, "Casa", "B", True)
         With vJoinCasa
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Casa_Id"), OperadoresFiltros._Igual, New TField("B", "Casa_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Casa_Id"), OperadoresFiltros.Igual, New TField("B", "Casa_Id"))
         End With
 
-        Dim vJoinCategoria As New TJoin(TTipoJoin.InnerJoin, "Categoria_Articulo", "C", True)
+        Dim vJoinCategoria As New TJoin(TTipoJoin.Inner, "Categoria_Articulo", "C", True)
         With vJoinCategoria
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("C", "Categoria_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
         End With
 
         ' The first subcategory level is an inner join, while levels 2 to 4 below are left joins.
         ' A product needs a first-level subcategory to appear, but may lack the deeper levels.
-        Dim vJoinSubCategoria As New TJoin(TTipoJoin.InnerJoin, "Subcategoria_Articulo", "E", True)
+        Dim vJoinSubCategoria As New TJoin(TTipoJoin.Inner, "Subcategoria_Articulo", "E", True)
         With vJoinSubCategoria
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("E", "Categoria_Id"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("E", "SubCategoria_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E", "Categoria_Id"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E", "SubCategoria_Id"))
         End With
 
-        Dim vJoinSubCategoria2 As New TJoin(TTipoJoin.LeftJoin, "Subcategoria2_Articulo", "E2", True)
+        Dim vJoinSubCategoria2 As New TJoin(TTipoJoin.Left, "Subcategoria2_Articulo", "E2", True)
         With vJoinSubCategoria2
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E2", "Emp_Id"))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("E2", "Categoria_Id"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("E2", "SubCategoria_Id"))
-            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("E2", "SubCategoria2_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E2", "Emp_Id"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E2", "Categoria_Id"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E2", "SubCategoria_Id"))
+            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E2", "SubCategoria2_Id"))
         End With
 
-        Dim vJoinSubCategoria3 As New TJoin(TTipoJoin.LeftJoin, "Subcategoria3_Articulo", "E3", True)
+        Dim vJoinSubCategoria3 As New TJoin(TTipoJoin.Left, "Subcategoria3_Articulo", "E3", True)
         With vJoinSubCategoria3
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E3", "Emp_Id"))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("E3", "Categoria_Id"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("E3", "SubCategoria_Id"))
-            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("E3", "SubCategoria2_Id"))
-            .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros._Igual, New TField("E3", "SubCategoria3_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E3", "Emp_Id"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E3", "Categoria_Id"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E3", "SubCategoria_Id"))
+            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E3", "SubCategoria2_Id"))
+            .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E3", "SubCategoria3_Id"))
         End With
 
-        Dim vJoinSubCategoria4 As New TJoin(TTipoJoin.LeftJoin, "Subcategoria4_Articulo", "E4", True)
+        Dim vJoinSubCategoria4 As New TJoin(TTipoJoin.Left, "Subcategoria4_Articulo", "E4", True)
         With vJoinSubCategoria4
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("E4", "Emp_Id"))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("E4", "Categoria_Id"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("E4", "SubCategoria_Id"))
-            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("E4", "SubCategoria2_Id"))
-            .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros._Igual, New TField("E4", "SubCategoria3_Id"))
-            .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros._Igual, New TField("E4", "SubCategoria4_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E4", "Emp_Id"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("E4", "Categoria_Id"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("E4", "SubCategoria_Id"))
+            .Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("E4", "SubCategoria2_Id"))
+            .Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("E4", "SubCategoria3_Id"))
+            .Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("E4", "SubCategoria4_Id"))
         End With
 
         ' Quotes in the parameter are doubled so they stay inside the SQL literal. The function's
         ' Emp_ID and Suc_ID columns are matched here against category and subcategory. The join is
         ' inner, so only products whose pair the function returns remain.
-        Dim vJoinSubcategorias As New TJoin(TTipoJoin.InnerJoin, "FN_Tabla_Sucursal('" + Replace(_Param.Subcategorias, "'", "''") + "')", "SUB", False)
+        Dim vJoinSubcategorias As New TJoin(TTipoJoin.Inner, "FN_Tabla_Sucursal('" + Replace(_Param.Subcategorias, "'", "''") + "')", "SUB", False)
         With vJoinSubcategorias
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros._Igual, New TField("SUB", "Emp_ID"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("SUB", "Suc_ID"))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("SUB", "Emp_ID"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("SUB", "Suc_ID"))
         End With
 
-        Dim vJoinArticuloProveedor As New TJoin(TTipoJoin.LeftJoin, "Articulo_x_Proveedor", "D", True)
+        Dim vJoinArticuloProveedor As New TJoin(TTipoJoin.Left, "Articulo_x_Proveedor", "D", True)
         With vJoinArticuloProveedor
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("D", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
             ' The Prov_Principal test sits in the join, not in the WHERE, so a product with no
             ' main supplier still appears with the ISNULL defaults. A product with more than one
             ' row flagged principal would appear once per such supplier.
-            .Where(New TField("D", "Prov_Principal"), OperadoresFiltros._Igual, New TValue(1))
+            .Where(New TField("D", "Prov_Principal"), OperadoresFiltros.Igual, New TValue(1))
         End With
 
-        Dim vJoinProveedor As New TJoin(TTipoJoin.LeftJoin, "Proveedor", "P", True)
+        Dim vJoinProveedor As New TJoin(TTipoJoin.Left, "Proveedor", "P", True)
         With vJoinProveedor
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("P", "Emp_Id"))
-            .Where(New TField("D", "Prov_Id"), OperadoresFiltros._Igual, New TField("P", "Prov_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
+            .Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual, New TField("P", "Prov_Id"))
         End With
 
         With mQueryProductos
@@ -163,9 +163,9 @@ Public Class TRegFact_VentasXAlerta
                 .Selected(New TValue("", "SubCategoria4_Nombre"))
             End If
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' An empty house list means no house filter.
-            If _Param.Casas <> "" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Casas))
+            If _Param.Casas <> "" Then .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
 
             ' Each comma-separated id is quoted and its quotes doubled. For example, "A1,B'2"
             ' becomes 'A1','B''2'. Entries are not trimmed, so "A1, B2" looks for " B2" with a
@@ -179,31 +179,31 @@ Public Class TRegFact_VentasXAlerta
                 ' Drops the trailing comma. Split returns at least one element, so the string is
                 ' never empty at this point.
                 vCadena = Mid(vCadena, 1, Len(vCadena) - 1)
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._IN, New TConjunto(vCadena))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(vCadena))
             End If
         End With
 
         '*****************************************************************************************************
         '   QUERY DE LA SUCURSALES
         '*****************************************************************************************************
-        Dim vJoinZona As New TJoin(TTipoJoin.InnerJoin, "Zona", "Z", True)
+        Dim vJoinZona As New TJoin(TTipoJoin.Inner, "Zona", "Z", True)
         With vJoinZona
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TField("Z", "Emp_Id"))
-            .Where(New TField("S", "Zona_Id"), OperadoresFiltros._Igual, New TField("Z", "Zona_Id"))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("Z", "Emp_Id"))
+            .Where(New TField("S", "Zona_Id"), OperadoresFiltros.Igual, New TField("Z", "Zona_Id"))
         End With
 
-        Dim vJoinNivel1 As New TJoin(TTipoJoin.InnerJoin, "Nivel1", "N1", True)
+        Dim vJoinNivel1 As New TJoin(TTipoJoin.Inner, "Nivel1", "N1", True)
         With vJoinNivel1
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TField("N1", "Emp_Id"))
-            .Where(New TField("S", "Nivel1_Id"), OperadoresFiltros._Igual, New TField("N1", "Nivel1_Id"))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("N1", "Emp_Id"))
+            .Where(New TField("S", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("N1", "Nivel1_Id"))
         End With
 
-        Dim vJoinNivel3 As New TJoin(TTipoJoin.InnerJoin, "Nivel3", "N3", True)
+        Dim vJoinNivel3 As New TJoin(TTipoJoin.Inner, "Nivel3", "N3", True)
         With vJoinNivel3
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TField("N3", "Emp_Id"))
-            .Where(New TField("S", "Nivel1_Id"), OperadoresFiltros._Igual, New TField("N3", "Nivel1_Id"))
-            .Where(New TField("S", "Nivel2_Id"), OperadoresFiltros._Igual, New TField("N3", "Nivel2_Id"))
-            .Where(New TField("S", "Nivel3_Id"), OperadoresFiltros._Igual, New TField("N3", "Nivel3_Id"))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("N3", "Emp_Id"))
+            .Where(New TField("S", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("N3", "Nivel1_Id"))
+            .Where(New TField("S", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("N3", "Nivel2_Id"))
+            .Where(New TField("S", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("N3", "Nivel3_Id"))
         End With
 
         With mQueryImprimir
@@ -225,9 +225,9 @@ Public Class TRegFact_VentasXAlerta
             .From(vJoinNivel1)
             .From(vJoinNivel3)
 
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' Unlike Casas, this filter is always applied. The branch list is used as given.
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
         End With
 
         '*****************************************************************************************************
@@ -289,7 +289,7 @@ Public Class TRegFact_VentasXAlerta
 				   FOR XML PATH(''), TYPE).value('.[1]', 'nvarchar(max)'), 1, 2, '')", "AlertasColores"))
 
             .From(New TFrom("Factura_Detalle_Alerta", "FDA", True))
-            .Where(New TField("FDA", "Tipo_Alerta_Id"), OperadoresFiltros._IN, New TConjunto(_Param.TipoAlertas))
+            .Where(New TField("FDA", "Tipo_Alerta_Id"), OperadoresFiltros.En, New TConjunto(_Param.TipoAlertas))
 
             ' Grouping on the full line key plus article yields one alert row per document and
             ' article. Every detail line of that article on that document matches the same row.
@@ -349,7 +349,7 @@ Public Class TRegFact_VentasXAlerta
 				   FOR XML PATH(''), TYPE).value('.[1]', 'nvarchar(max)'), 1, 2, '')", "AlertasColores"))
 
             .From(New TFrom("Ticket_Detalle_Alerta", "FDA", True))
-            .Where(New TField("FDA", "Tipo_Alerta_Id"), OperadoresFiltros._IN, New TConjunto(_Param.TipoAlertas))
+            .Where(New TField("FDA", "Tipo_Alerta_Id"), OperadoresFiltros.En, New TConjunto(_Param.TipoAlertas))
 
             .GroupBy("FDA", "Articulo_Id")
             .GroupBy("FDA", "Emp_Id")
@@ -362,75 +362,75 @@ Public Class TRegFact_VentasXAlerta
         '*****************************************************************************************************
         '   QUERY DE CONTENIDOS FACTURAS
         '*****************************************************************************************************
-        Dim vJoinFacturaDetalle As New TJoin(TTipoJoin.InnerJoin, "Factura_Detalle", "FD", True)
+        Dim vJoinFacturaDetalle As New TJoin(TTipoJoin.Inner, "Factura_Detalle", "FD", True)
         With vJoinFacturaDetalle
-            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros._Igual, New TField("FD", "Emp_Id"))
-            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("FD", "TipoDoc_Id"))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros._Igual, New TField("FD", "Suc_Id"))
-            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros._Igual, New TField("FD", "Caja_Id"))
-            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros._Igual, New TField("FD", "Factura_Id"))
+            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
+            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Id"))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Id"))
+            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("FD", "Caja_Id"))
+            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TField("FD", "Factura_Id"))
         End With
 
         ' Inner join: only detail lines with at least one alert of the chosen types reach the
         ' report.
-        Dim vJoinFacturaAlertas As New TJoin(TTipoJoin.InnerJoin, mQueryImprimirENCABEZADO, "FFDA")
+        Dim vJoinFacturaAlertas As New TJoin(TTipoJoin.Inner, mQueryImprimirENCABEZADO, "FFDA")
         With vJoinFacturaAlertas
-            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Emp_Id"))
-            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("FFDA", "TipoDoc_Id"))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Suc_Id"))
-            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Caja_Id"))
-            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Factura_Id"))
-            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Articulo_Id"))
+            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Emp_Id"))
+            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FFDA", "TipoDoc_Id"))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Suc_Id"))
+            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Caja_Id"))
+            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Factura_Id"))
+            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Articulo_Id"))
         End With
 
         '*****************************************************************************************************
         '   QUERY DE CONTENIDOS TICKETS
         '*****************************************************************************************************
-        Dim vJoinTicketDetalle As New TJoin(TTipoJoin.InnerJoin, "Ticket_Detalle", "FD", True)
+        Dim vJoinTicketDetalle As New TJoin(TTipoJoin.Inner, "Ticket_Detalle", "FD", True)
         With vJoinTicketDetalle
-            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros._Igual, New TField("FD", "Emp_Id"))
-            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("FD", "TipoDoc_Id"))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros._Igual, New TField("FD", "Suc_Id"))
-            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros._Igual, New TField("FD", "Caja_Id"))
-            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros._Igual, New TField("FD", "Factura_Id"))
+            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FD", "Emp_Id"))
+            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Id"))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Id"))
+            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("FD", "Caja_Id"))
+            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TField("FD", "Factura_Id"))
         End With
 
-        Dim vJoinTicketAlertas As New TJoin(TTipoJoin.InnerJoin, mQueryImprimirDETALLE, "FFDA")
+        Dim vJoinTicketAlertas As New TJoin(TTipoJoin.Inner, mQueryImprimirDETALLE, "FFDA")
         With vJoinTicketAlertas
-            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Emp_Id"))
-            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("FFDA", "TipoDoc_Id"))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Suc_Id"))
-            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Caja_Id"))
-            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Factura_Id"))
-            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros._Igual, New TField("FFDA", "Articulo_Id"))
+            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Emp_Id"))
+            .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FFDA", "TipoDoc_Id"))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Suc_Id"))
+            .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Caja_Id"))
+            .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Factura_Id"))
+            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("FFDA", "Articulo_Id"))
         End With
 
         '******************************************************************************************************
         '   JOIN PARA PODER LIGAR CON PRODUCTOS 
         '******************************************************************************************************
-        Dim vJoinProductos As New TJoin(TTipoJoin.InnerJoin, mQueryProductos, "E")
+        Dim vJoinProductos As New TJoin(TTipoJoin.Inner, mQueryProductos, "E")
         With vJoinProductos
-            .Where(New TField("FD", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
-            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros._Igual, New TField("E", "Articulo_Id"))
+            .Where(New TField("FD", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("FD", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
         End With
 
-        Dim vJoinSucursales As New TJoin(TTipoJoin.InnerJoin, mQueryImprimir, "H")
+        Dim vJoinSucursales As New TJoin(TTipoJoin.Inner, mQueryImprimir, "H")
         With vJoinSucursales
-            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros._Igual, New TField("H", "Emp_Id"))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros._Igual, New TField("H", "Suc_Id"))
+            .Where(New TField("FE", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("H", "Suc_Id"))
         End With
 
         ' Derived amounts. The discount is taken per unit because it is subtracted before
         ' multiplying by quantity. For price 10, discount 1, quantity 3 and unit cost 6: price 9,
         ' sale 27, cost 18, profit 9, and 9 / 27 * 100 = 33.33.
         Dim vCampoPrecioUnitario As New TExpOperation(New TField("FD", "Detalle_Precio_Unitario"), OperacionExp.Resta, New TField("FD", "Detalle_Descuento_Monto"), "Precio_Unitario")
-        Dim vCampoVentaTotal As New TExpOperation(vCampoPrecioUnitario, OperacionExp.Multiplicacion, New TField("FD", "Detalle_Cantidad"), "Venta_Total")
-        Dim vCampoCostoTotal As New TExpOperation(New TField("FD", "Detalle_Costo_Unitario"), OperacionExp.Multiplicacion, New TField("FD", "Detalle_Cantidad"), "Costo_Total")
+        Dim vCampoVentaTotal As New TExpOperation(vCampoPrecioUnitario, OperacionExp.Mult, New TField("FD", "Detalle_Cantidad"), "Venta_Total")
+        Dim vCampoCostoTotal As New TExpOperation(New TField("FD", "Detalle_Costo_Unitario"), OperacionExp.Mult, New TField("FD", "Detalle_Cantidad"), "Costo_Total")
         Dim vCampoGanancia As New TExpOperation(vCampoVentaTotal, OperacionExp.Resta, vCampoCostoTotal, "Ganancia")
         ' Only the scaled expression below is selected. This one exists as its operand, which is
         ' why both share the alias PorcGanancia.
-        Dim vCampoPorcGanancia As New TExpOperation(vCampoGanancia, OperacionExp.Division, New TField("", "NULLIF((FD.Detalle_Precio_Unitario - FD.Detalle_Descuento_Monto) * FD.Detalle_Cantidad, 0)"), "PorcGanancia")
-        Dim vCampoPorcGananciaM As New TExpOperation(vCampoPorcGanancia, OperacionExp.Multiplicacion, New TValue(100), "PorcGanancia")
+        Dim vCampoPorcGanancia As New TExpOperation(vCampoGanancia, OperacionExp.Div, New TField("", "NULLIF((FD.Detalle_Precio_Unitario - FD.Detalle_Descuento_Monto) * FD.Detalle_Cantidad, 0)"), "PorcGanancia")
+        Dim vCampoPorcGananciaM As New TExpOperation(vCampoPorcGanancia, OperacionExp.Mult, New TValue(100), "PorcGanancia")
 
         With mQueryFact
             ' Column names of a UNION come from its first query. That is why only this query
@@ -504,8 +504,8 @@ Public Class TRegFact_VentasXAlerta
             ' Fecha_Fin plus one day with < covers the whole last day, but not a document
             ' stamped exactly at midnight of the next day. For example, an end of the 31st takes
             ' documents up to the 1st at 00:00:00 exclusive.
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With mQueryTick
@@ -571,18 +571,18 @@ Public Class TRegFact_VentasXAlerta
             .From(vJoinProductos)
             .From(vJoinSucursales)
 
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros._Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("FE", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
-            .OrdenBy("H", "Zona_Id", TipoOrden.Desendente)
-            .OrdenBy("H", "Suc_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "Categoria_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "SubCategoria_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "SubCategoria2_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "SubCategoria3_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "SubCategoria4_Id", TipoOrden.Desendente)
-            .OrdenBy("E", "Articulo_Principal", TipoOrden.Desendente)
-            .OrdenBy("", "Factura_Fecha", TipoOrden.Desendente)
+            .OrdenBy("H", "Zona_Id", TipoOrden.Descendente)
+            .OrdenBy("H", "Suc_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "Categoria_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "SubCategoria_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "SubCategoria2_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "SubCategoria3_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "SubCategoria4_Id", TipoOrden.Descendente)
+            .OrdenBy("E", "Articulo_Principal", TipoOrden.Descendente)
+            .OrdenBy("", "Factura_Fecha", TipoOrden.Descendente)
         End With
 
         ' Invoices first, so the column names of mQueryFact are the ones the result uses.

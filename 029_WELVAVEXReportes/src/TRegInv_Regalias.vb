@@ -26,7 +26,7 @@ Public Class TRegInv_Regalias
 
         ' All four keys are needed so that lines from another branch or register with the same
         ' Regalia_Id are not mixed in.
-        Dim JoinDetalle As New TJoin(TTipoJoin.INNER_JOIN, "Regalia_Detalle", "B", True)
+        Dim JoinDetalle As New TJoin(TTipoJoin.Inner, "Regalia_Detalle", "B", True)
         With JoinDetalle
             .Where(New TField("A", "Emp_Id"), New TField("B", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), New TField("B", "Suc_Id"))
@@ -34,7 +34,7 @@ Public Class TRegInv_Regalias
             .Where(New TField("A", "Caja_Id"), New TField("B", "Caja_Id"))
         End With
 
-        Dim JoinSucursal As New TJoin(TTipoJoin.INNER_JOIN, "Sucursal", "C", True)
+        Dim JoinSucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "C", True)
         With JoinSucursal
             .Where(New TField("A", "Emp_Id"), New TField("C", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), New TField("C", "Suc_Id"))
@@ -42,19 +42,19 @@ Public Class TRegInv_Regalias
 
         ' Inner joins drop any gift line whose article, brand, seller or branch has no matching
         ' row.
-        Dim JoinArticulo As New TJoin(TTipoJoin.INNER_JOIN, "Articulo", "D", True)
+        Dim JoinArticulo As New TJoin(TTipoJoin.Inner, "Articulo", "D", True)
         With JoinArticulo
             .Where(New TField("A", "Emp_Id"), New TField("D", "Emp_Id"))
             .Where(New TField("B", "Articulo_Id"), New TField("D", "Articulo_Id"))
         End With
 
-        Dim JoinCasa As New TJoin(TTipoJoin.INNER_JOIN, "Casa", "E", True)
+        Dim JoinCasa As New TJoin(TTipoJoin.Inner, "Casa", "E", True)
         With JoinCasa
             .Where(New TField("D", "Emp_Id"), New TField("E", "Emp_Id"))
             .Where(New TField("D", "Casa_Id"), New TField("E", "Casa_Id"))
         End With
 
-        Dim JoinVendedor As New TJoin(TTipoJoin.INNER_JOIN, "Vendedor", "F", True)
+        Dim JoinVendedor As New TJoin(TTipoJoin.Inner, "Vendedor", "F", True)
         With JoinVendedor
             .Where(New TField("A", "Emp_Id"), New TField("F", "Emp_Id"))
             .Where(New TField("A", "Vendedor_Id"), New TField("F", "Vendedor_Id"))
@@ -84,19 +84,19 @@ Public Class TRegInv_Regalias
 
             ' An empty list means all branches.
             If _Param.Sucursales <> "" Then
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             End If
 
             ' Dates are compared as YYYYMMDD text, so Fecha_Inicio and Fecha_Fin must use that
             ' format; both bounds are inclusive.
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             If _Param.Casas <> "" Then
-                .Where(New TField("D", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
+                .Where(New TField("D", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             End If
 
-            .OrdenBy("A", "Regalia_Fecha", TipoOrden.ASC)
+            .OrdenBy("A", "Regalia_Fecha", TipoOrden.Ascendente)
         End With
     End Sub
 

@@ -41,12 +41,12 @@ Public Class TRepBitacoraAgenteWeb
             .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("C", "Vendedor_Id"))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.In, New TConjunto(_Param.Vendedores))
+            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
 
             ' The date filter compares Fecha_Inicia after it is formatted, and the end bound is
             ' inclusive (<=), unlike the transactions report.
-            .Where(New TDateTOString(New TField("A", "Fecha_Inicia"), FormatoFechas.FormatSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Fecha_Inicia"), FormatoFechas.FormatSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Fecha_Inicia"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Fecha_Inicia"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
 
         End With

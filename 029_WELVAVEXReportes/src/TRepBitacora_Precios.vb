@@ -110,21 +110,21 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
             ' Branches are always restricted to _Param.Sucursales. There is no "all branches"
             ' switch like the one for articles.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             ' Each branch takes exactly one Documento_Tipo code and tags its rows with a fixed
             ' Forma_Cambio label. Log rows whose type matches none of the seven codes never appear
             ' in the report. The codes are compared exactly as written, mixed case included, so
             ' whether "Cat" or "Pre" also matches other casings depends on the column's collation.
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("ACO"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, and the test is strictly less than, so
             ' the whole last day is included even when Bitacora_Fecha carries a time. With
             ' Fecha_Inicio 1 March and Fecha_Fin 31 March, a change at 31 March 18:45 is kept and
             ' one at 1 April 00:00 is not. This assumes Fecha_Fin is at midnight. AddDays keeps
             ' any time part, so 31 March 10:00 would admit changes up to 1 April 10:00. The same
             ' pair of bounds is repeated in every branch and must stay identical.
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec002
@@ -181,11 +181,11 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Documento_id"), OperadoresFiltros.IGUAL, New TField("C", "Ajuste_Id"))
             .Where(New TField("C", "Ajuste_Usuario_Aplica"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("AJP"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec003
@@ -242,11 +242,11 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Documento_id"), OperadoresFiltros.IGUAL, New TField("C", "Boleta_Id"))
             .Where(New TField("C", "Boleta_Usuario_Aplica"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("LOC"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec004
@@ -303,11 +303,11 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Documento_id"), OperadoresFiltros.IGUAL, New TField("C", "Boleta_Id"))
             .Where(New TField("C", "Boleta_Usuario_Aplica"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("EXT"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec005
@@ -362,11 +362,11 @@ Public Class TRepBitacora_Precios
             ' A row whose Usuario_Id has no match in Seg_Usuario is dropped.
             .Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("Cat"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec006
@@ -419,11 +419,11 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IGUAL, New TField("S", "Suc_Id"))
             .Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("MAS"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Selec007
@@ -476,11 +476,11 @@ Public Class TRepBitacora_Precios
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IGUAL, New TField("S", "Suc_Id"))
             .Where(New TField("A", "Usuario_Id"), OperadoresFiltros.IGUAL, New TField("D", "Usuario_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             .Where(New TField("A", "Documento_Tipo"), OperadoresFiltros.IGUAL, New TValue("Pre"))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MENOR_QUE, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Bitacora_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             ' Only this last branch declares an ordering. None of the other six selects sets one.
             .OrdenBy("A", "Articulo_Id", TipoOrden.ASCENDENTE)
         End With

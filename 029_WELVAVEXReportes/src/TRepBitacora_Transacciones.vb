@@ -53,7 +53,7 @@ Public Class TRepBitacora_Transacciones
 
         ' Left outer join, so documents without a credit note still appear, with empty NC columns
         ' from the isNull expressions.
-        Dim JnNotaCredito As New TJoin(TTipoJoin.LeftOuter, "Factura_Devolucion", "FD", True)
+        Dim JnNotaCredito As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "FD", True)
         With JnNotaCredito
             ' All six key columns must match, so a credit note is tied to exactly one document of
             ' one till and document type.
@@ -83,9 +83,9 @@ Public Class TRepBitacora_Transacciones
 
             .From(New TFrom("Factura_Encabezado", True))
             .Where(New TField("", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' Strict less-than on the day after Fecha_Fin covers the whole end day: if Fecha_Fin
             ' is the 10th, rows up to 23:59 on the 10th are kept.
             .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
@@ -111,9 +111,9 @@ Public Class TRepBitacora_Transacciones
 
             .From(New TFrom("Ticket_Encabezado", True))
             .Where(New TField("", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("", "SubDoc_id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
         End With

@@ -72,12 +72,12 @@ Public Class TRepCom_ArticulosSugeridos
             ' Both bounds compare the creation date as YYYYMMDD text. That text sorts like the
             ' date because year, month and day have fixed widths. Fecha_Inicio and Fecha_Fin must
             ' use the same eight-digit form, and both bounds are inclusive.
-            .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' When all articles are requested, no article filter is added. Otherwise only the ids
             ' in Articulos are listed.
             If _Param.TodosArticulos = False Then
-                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Every join also matches Emp_Id, so rows of different companies never pair up. A

@@ -21,14 +21,14 @@ Public Class TRepCom_Comision_X_Vendedor
         ' Parameters are added in this order: company, branches, salespeople, start date, end
         ' date, detail flag. Sets and dates are sent as text.
         _Store_Procedure.SpName = "Rep_Fact_Comision_Vendedor"
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Parametro)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Parametro)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Parametro)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Input)
         ' CStr formats the dates using the current culture, so the text sent depends on the
         ' regional settings.
-        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Fecha_Inicio)), TTipoParamSP.Parametro)
-        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Fecha_Fin)), TTipoParamSP.Parametro)
-        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Detallado)), TTipoParamSP.Parametro)
+        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Fecha_Inicio)), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Fecha_Fin)), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(CStr(_Param.Detallado)), TTipoParamSP.Input)
 
     End Sub
 

@@ -31,16 +31,16 @@ Public Class TRepCom_Demanda
 
             ' These conditions tie each demand row to its branch and to the item record of the
             ' same company.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("C", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both date bounds are inclusive, so rows dated on the start or end date are kept.
-            .Where(New TField("A", "Demanda_Fecha"), OperadoresFiltros._Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Demanda_Fecha"), OperadoresFiltros._Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Demanda_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Demanda_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 

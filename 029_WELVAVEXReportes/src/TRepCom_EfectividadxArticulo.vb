@@ -48,11 +48,11 @@ Public Class TRepCom_EfectividadxArticulo
             ' Only orders in state AP are counted.
             .Where(New TField("OE", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both date bounds are inclusive and are compared as DD_MM_YYYY strings, so
             ' Fecha_Inicio and Fecha_Fin must use that format.
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))

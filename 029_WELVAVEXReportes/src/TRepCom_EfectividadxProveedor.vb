@@ -36,11 +36,11 @@ Public Class TRepCom_EfectividadxProveedor
             .Where(New TField("OE", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             ' Only branches listed in Sucursales are included.
-            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.In, New TConjunto(Me._Param.Sucursales))
+            .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
             ' The creation date is compared as YYYYMMDD text, so Fecha_Inicio and Fecha_Fin must
             ' use that format. Both bounds are inclusive and the time of day is ignored.
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
 
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))

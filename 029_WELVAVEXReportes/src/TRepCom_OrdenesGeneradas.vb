@@ -57,14 +57,14 @@ Public Class TRepCom_OrdenesGeneradas
 
             ' The suggestion number range is inclusive. For example, 100 to 105 covers six
             ' suggestions.
-            .Where(New TField("E", "Sugerido_Id"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("E", "Sugerido_Id"), OperadoresFiltros.Menor_Igual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("E", "Sugerido_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("E", "Sugerido_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
             ' This always limits the report to approved and sent suggestions, whatever the caller
             ' set. The quoted list goes to the IN set as it stands. Estado keeps this value in the
             ' parameter object afterwards.
             _Param.Estado = "'AP','EN'"
-            .Where(New TField("E", "Sugerido_Estado"), OperadoresFiltros.In, New TConjunto(_Param.Estado))
+            .Where(New TField("E", "Sugerido_Estado"), OperadoresFiltros.En, New TConjunto(_Param.Estado))
 
 
             ' Order details join the branch and the suggestion header on company as well as id, so

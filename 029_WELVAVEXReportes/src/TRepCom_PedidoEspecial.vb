@@ -30,22 +30,22 @@ Public Class TRepCom_PedidoEspecial
 
             ' All three columns must match, so an order id is only paired with detail lines of
             ' the same company and branch.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros._Igual, New TField("B", "Suc_id"))
-            .Where(New TField("A", "Pedido_Id"), OperadoresFiltros._Igual, New TField("B", "Pedido_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
+            .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
 
             ' The branch is joined on the header's company and branch, which supplies
             ' Suc_Nombre.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("C", "Suc_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Each upper bound is applied, so a row must be at or before Fecha_Fin and also
             ' before the day after it.
-            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros._Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros._Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros._Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
         End With
 

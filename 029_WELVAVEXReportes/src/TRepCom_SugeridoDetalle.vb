@@ -22,7 +22,7 @@ Public Class TRepCom_SugeridoDetalle
     ''' <remarks></remarks>
     Protected Overrides Sub Generar_Query()
         'Columnas costo especificas de este reporte
-        Dim CstoDetalle = New TExpOperation(New TField("D", "Costo"), OperacionExp.Multiplicación, New TField("D", "Cantidad"))
+        Dim CstoDetalle = New TExpOperation(New TField("D", "Costo"), OperacionExp.Mult, New TField("D", "Cantidad"))
 
         ' These suggestion and purchasing-centre columns are selected for every grouping type. The
         ' Select Case below only adds the Ubicacion column, the tables and the totals.
@@ -57,9 +57,9 @@ Public Class TRepCom_SugeridoDetalle
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
                     ' Both date bounds are inclusive. The creation date is compared as a
                     ' DD_MM_YYYY string, so Fecha_Inicio and Fecha_Fin must use that same format.
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
                     .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                     ' The branch comes from each detail line, not from the suggestion header. The
                     ' lines of one suggestion are therefore split by the branch on each line.
@@ -91,9 +91,9 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
 
                     ' The left join keeps detail lines that have no matching supplier. An inner
                     ' join would drop them from the totals.
@@ -133,9 +133,9 @@ Public Class TRepCom_SugeridoDetalle
                     .From(JoinProv)
 
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
-                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Centros_Compra))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("CC", "Emp_Id"))
                     .Where(New TField("E", "Centro_Compras"), OperadoresFiltros.Igual, New TField("CC", "CC_Id"))
 

@@ -16,53 +16,53 @@ Public Class TRepCotizacionesPendientes
         With Case1
             .AddWhen(New TField("A", "Articulo_Codigo_Principal"), New TField("ESDP", "Articulo_Id"))
         End With
-        Join1 = New TJoin(TTipoJoin.JOIN_LEFT, "Sucursal", "S", True)
+        Join1 = New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
         With Join1
-            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.EQ, New TField("S", "Emp_Id"))
-            .Where(New TField("EOEP", "Orden_Suc_Factura"), OperadoresFiltros.EQ, New TField("S", "Suc_Id"))
+            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            .Where(New TField("EOEP", "Orden_Suc_Factura"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
         End With
 
-        Join2 = New TJoin(TTipoJoin.JOIN_LEFT, "Exp_Suborden_Detalle_Par", "ESDP", True)
+        Join2 = New TJoin(TTipoJoin.Left, "Exp_Suborden_Detalle_Par", "ESDP", True)
         With Join2
-            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.EQ, New TField("ESDP", "Emp_Id"))
-            .Where(New TField("EOEP", "CC_Id"), OperadoresFiltros.EQ, New TField("ESDP", "CC_Id"))
-            .Where(New TField("EOEP", "Orden_Id"), OperadoresFiltros.EQ, New TField("ESDP", "Orden_Id"))
+            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.Igual, New TField("ESDP", "Emp_Id"))
+            .Where(New TField("EOEP", "CC_Id"), OperadoresFiltros.Igual, New TField("ESDP", "CC_Id"))
+            .Where(New TField("EOEP", "Orden_Id"), OperadoresFiltros.Igual, New TField("ESDP", "Orden_Id"))
         End With
 
-        Join3 = New TJoin(TTipoJoin.JOIN_LEFT, "Articulo", "A", True)
+        Join3 = New TJoin(TTipoJoin.Left, "Articulo", "A", True)
         With Join3
-            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.EQ, New TField("A", "Emp_Id"))
-            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.EQ, New TField("A", "Articulo_Id"))
+            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
         End With
 
-        Join4 = New TJoin(TTipoJoin.JOIN_LEFT, "Cliente", "C", True)
+        Join4 = New TJoin(TTipoJoin.Left, "Cliente", "C", True)
         With Join4
-            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.EQ, New TField("C", "Emp_Id"))
-            .Where(New TField("EOEP", "Cliente_Id"), OperadoresFiltros.EQ, New TField("C", "Cliente_Id"))
+            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("EOEP", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
         End With
 
         ' These are inner joins, so a line with no tax row or no discount row is left out of
         ' the report entirely.
-        Join5 = New TJoin(TTipoJoin.JOIN_INNER, "Exp_Suborden_Detalle_Impuesto_Par", "ESDIP", True)
+        Join5 = New TJoin(TTipoJoin.Inner, "Exp_Suborden_Detalle_Impuesto_Par", "ESDIP", True)
         With Join5
-            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.EQ, New TField("ESDIP", "Emp_Id"))
-            .Where(New TField("ESDP", "Suc_Id"), OperadoresFiltros.EQ, New TField("ESDIP", "Suc_Id"))
-            .Where(New TField("ESDP", "Orden_Id"), OperadoresFiltros.EQ, New TField("ESDIP", "Orden_Id"))
-            .Where(New TField("ESDP", "CC_Id"), OperadoresFiltros.EQ, New TField("ESDIP", "CC_Id"))
-            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.EQ, New TField("ESDIP", "Articulo_Id"))
+            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.Igual, New TField("ESDIP", "Emp_Id"))
+            .Where(New TField("ESDP", "Suc_Id"), OperadoresFiltros.Igual, New TField("ESDIP", "Suc_Id"))
+            .Where(New TField("ESDP", "Orden_Id"), OperadoresFiltros.Igual, New TField("ESDIP", "Orden_Id"))
+            .Where(New TField("ESDP", "CC_Id"), OperadoresFiltros.Igual, New TField("ESDIP", "CC_Id"))
+            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("ESDIP", "Articulo_Id"))
         End With
-        Join6 = New TJoin(TTipoJoin.JOIN_INNER, "Exp_Orden_Detalle_Descuento_Par", "EODDP", True)
+        Join6 = New TJoin(TTipoJoin.Inner, "Exp_Orden_Detalle_Descuento_Par", "EODDP", True)
         With Join6
-            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.EQ, New TField("EODDP", "Emp_Id"))
-            .Where(New TField("ESDP", "Suc_Id"), OperadoresFiltros.EQ, New TField("EODDP", "Suc_Id"))
-            .Where(New TField("ESDP", "Orden_Id"), OperadoresFiltros.EQ, New TField("EODDP", "Orden_Id"))
-            .Where(New TField("ESDP", "CC_Id"), OperadoresFiltros.EQ, New TField("EODDP", "CC_Id"))
-            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.EQ, New TField("EODDP", "Articulo_Id"))
+            .Where(New TField("ESDP", "Emp_Id"), OperadoresFiltros.Igual, New TField("EODDP", "Emp_Id"))
+            .Where(New TField("ESDP", "Suc_Id"), OperadoresFiltros.Igual, New TField("EODDP", "Suc_Id"))
+            .Where(New TField("ESDP", "Orden_Id"), OperadoresFiltros.Igual, New TField("EODDP", "Orden_Id"))
+            .Where(New TField("ESDP", "CC_Id"), OperadoresFiltros.Igual, New TField("EODDP", "CC_Id"))
+            .Where(New TField("ESDP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("EODDP", "Articulo_Id"))
         End With
-        Join7 = New TJoin(TTipoJoin.JOIN_INNER, "Marca_Comercial", "MC", True)
+        Join7 = New TJoin(TTipoJoin.Inner, "Marca_Comercial", "MC", True)
         With Join7
-            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.EQ, New TField("MC", "Emp_Id"))
-            .Where(New TField("EOEP", "Marca_Comercial_Id"), OperadoresFiltros.EQ, New TField("MC", "Marca_Comercial_Id"))
+            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.Igual, New TField("MC", "Emp_Id"))
+            .Where(New TField("EOEP", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("MC", "Marca_Comercial_Id"))
         End With
 
         With _Query
@@ -110,13 +110,13 @@ Public Class TRepCotizacionesPendientes
             If Param.Param.Utiliza_Marcas_Comerciales = True Then
                 .From(Join7)
             End If
-            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.EQ, New TValue(_Param.Empresa))
-            .Where(New TField("EOEP", "Orden_Suc_Factura"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("EOEP", "Estatus_Id"), OperadoresFiltros.EQ, New TValue("C"))
+            .Where(New TField("EOEP", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("EOEP", "Orden_Suc_Factura"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("EOEP", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("C"))
             ' Style 112 turns the timestamp into a yyyymmdd string, so the time of day plays
             ' no part in the range check.
-            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.GET, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.LET, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(Varchar(10), EOEP.Orden_Inicio_Registro, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Every non-aggregated column in the select list must appear here, or SQL Server
             ' rejects the grouped query.
@@ -141,10 +141,10 @@ Public Class TRepCotizacionesPendientes
             .GroupBy("EOEP", "Orden_Id")
             .GroupBy("C", "Cliente_Plazo_Validez_Cotizacion")
 
-            .OrdenBy(New TField("EOEP", "Orden_Suc_Factura"), TipoOrden.ASC)
-            .OrdenBy(New TField("ESDP", "Articulo_Id"), TipoOrden.ASC)
-            .OrdenBy(New TField("A", "Articulo_Codigo_Principal"), TipoOrden.ASC)
-            .OrdenBy(New TField("EOEP", "Orden_Id"), TipoOrden.ASC)
+            .OrdenBy(New TField("EOEP", "Orden_Suc_Factura"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("ESDP", "Articulo_Id"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("A", "Articulo_Codigo_Principal"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("EOEP", "Orden_Id"), TipoOrden.Ascendente)
         End With
     End Sub
 

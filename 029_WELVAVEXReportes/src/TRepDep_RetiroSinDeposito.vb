@@ -55,10 +55,10 @@ Public Class TRepDep_RetiroSinDeposito
 
         ' The order of these calls sets the argument order sent to
         ' Rep_Depositos_RetirosPendientes. No bank list is passed.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP._Input)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP._Input)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP._Input)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP._Input)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
 
         If _Store_Procedure.Execute Then
 

@@ -51,23 +51,23 @@ Public Class TRepDoc_Guias
             .From(New TFrom("Chofer", "CH", True))
             ' Each joined table is held to the same company, because the joins below match on
             ' ids alone.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("R", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("CA", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("CH", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Camion_Id"), OperadoresFiltros._Igual, New TField("CA", "Camion_Id"))
-            .Where(New TField("A", "Chofer_Id"), OperadoresFiltros._Igual, New TField("CH", "Chofer_Id"))
-            .Where(New TField("B", "Usuario_Id"), OperadoresFiltros._Igual, New TField("A", "Guia_Usuario_Crea"))
-            .Where(New TField("R", "Ruta_Id"), OperadoresFiltros._Igual, New TField("A", "Ruta_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("R", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("CA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("CH", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Camion_Id"), OperadoresFiltros.Igual, New TField("CA", "Camion_Id"))
+            .Where(New TField("A", "Chofer_Id"), OperadoresFiltros.Igual, New TField("CH", "Chofer_Id"))
+            .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Guia_Usuario_Crea"))
+            .Where(New TField("R", "Ruta_Id"), OperadoresFiltros.Igual, New TField("A", "Ruta_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The creation date becomes a separator-free string and is compared as text.
             ' Fecha_Inicio and Fecha_Fin must use that same format for the bounds to order
             ' correctly. Both ends are inclusive.
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Menoroigual, New TValue(_Param.Fecha_Fin))
-            .OrdenBy("A", "Guia_Id", TipoOrden._Ascendente)
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .OrdenBy("A", "Guia_Id", TipoOrden.Ascendente)
         End With
     End Sub
 
@@ -109,27 +109,27 @@ Public Class TRepDoc_Guias
             .From(New TFrom("Cliente", "C", True))
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Inv_Despacho_Encabezado", "D", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
-            .Where(New TField("A", "Guia_Id"), OperadoresFiltros._Igual, New TField("B", "Guia_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("A", "Guia_Id"), OperadoresFiltros.Igual, New TField("B", "Guia_Id"))
             ' A guide line is matched to its dispatch by center, branch, order and sub-order
             ' together. Dropping any one of these would pair the line with dispatches from
             ' other orders.
-            .Where(New TField("B", "CEDI_Id"), OperadoresFiltros._Igual, New TField("D", "CEDI_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("D", "Suc_Id"))
-            .Where(New TField("B", "Documento_Id"), OperadoresFiltros._Igual, New TField("D", "Pedido_Id"))
-            .Where(New TField("B", "SubDocumento_Id"), OperadoresFiltros._Igual, New TField("D", "SubPedido_Id"))
-            .Where(New TField("D", "Cliente_Id"), OperadoresFiltros._Igual, New TField("C", "Cliente_Id"))
+            .Where(New TField("B", "CEDI_Id"), OperadoresFiltros.Igual, New TField("D", "CEDI_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
+            .Where(New TField("B", "Documento_Id"), OperadoresFiltros.Igual, New TField("D", "Pedido_Id"))
+            .Where(New TField("B", "SubDocumento_Id"), OperadoresFiltros.Igual, New TField("D", "SubPedido_Id"))
+            .Where(New TField("D", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
             ' Uses the same branch and date filters as the header query, so detail rows come
             ' from the same selection and relate to header rows by Guia_Id.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._En, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Menoroigual, New TValue(_Param.Fecha_Fin))
-            .OrdenBy("A", "Guia_Id", TipoOrden._Ascendente)
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .OrdenBy("A", "Guia_Id", TipoOrden.Ascendente)
         End With
 
         If _Tabla.Open Then

@@ -58,12 +58,12 @@ Public Class TRepEntradaMercaderia_Resumido
             .From(New TFrom("Proveedor", "D", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The slip date is turned into yyyyMMdd text before comparing, so the time of day
             ' plays no part. Fecha_Inicio and Fecha_Fin have to be in the same text form, where
             ' text order matches date order.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_o_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Filters on the stored status code, such as AP, not on the label produced by the
             ' CASE.
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
@@ -104,9 +104,9 @@ Public Class TRepEntradaMercaderia_Resumido
             .From(New TFrom("Proveedor", "D", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_o_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
 

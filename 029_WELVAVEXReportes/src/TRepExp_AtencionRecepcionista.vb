@@ -22,10 +22,10 @@ Public Class TRepExp_AtencionRecepcionista
         _Store_Procedure.SpName = "Rep_Exp_Atencion_Recepcionista"
         ' Company, call center, start date and end date, kept in the order the procedure
         ' declares its parameters.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.CallCenter), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.SC)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CallCenter), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
 
     End Sub
 

@@ -31,8 +31,8 @@ Public Class TRepExp_ClienteFrecuente
             ' Only orders with status T are counted.
             .Where(New TField("O", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("'T'"))
             ' Both date bounds are inclusive and apply to the order's start time.
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("O", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
             .Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("X", "Emp_Id"))

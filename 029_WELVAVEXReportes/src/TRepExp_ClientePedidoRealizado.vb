@@ -38,8 +38,8 @@ Public Class TRepExp_ClientePedidoRealizado
             .Where(New TField("U", "Ubicacion_Id"), OperadoresFiltros.Diferente, New TValue("''"))
             ' The range is tested against the location's last order date, so each location
             ' appears at most once, whatever number of orders it had.
-            .Where(New TField("U", "Ubicacion_Ultima_Orden"), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("U", "Ubicacion_Ultima_Orden"), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("U", "Ubicacion_Ultima_Orden"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("U", "Ubicacion_Ultima_Orden"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("U", "Emp_Id"), OperadoresFiltros.Igual, New TField("T", "Emp_Id"))
             .Where(New TField("U", "CC_Id"), OperadoresFiltros.Igual, New TField("T", "CC_Id"))

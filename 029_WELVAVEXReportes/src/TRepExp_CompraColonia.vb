@@ -14,7 +14,7 @@ Public Class TRepExp_CompraColonia
 
         ' Line amount is quantity billed times unit price. For example, 3 at 2.50 plus 1 at
         ' 4.00 gives Venta 11.50 and Articulos 4.
-        Dim Total As New TExpOperation(New TField("D", "Detalle_Facturar"), OperacionExp.Multiplicacion, New TField("D", "Detalle_Precio_Unit"))
+        Dim Total As New TExpOperation(New TField("D", "Detalle_Facturar"), OperacionExp.Mult, New TField("D", "Detalle_Precio_Unit"))
 
         With _Query
             ' The alias is quoted because it contains a space. The text gives the same
@@ -39,8 +39,8 @@ Public Class TRepExp_CompraColonia
             ' Only orders with status T are included. The date range is tested on the
             ' completion date, which is also the Fecha column, not the start time.
             .Where(New TField("E", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("'T'"))
-            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("E", "CC_Id"), OperadoresFiltros.Igual, New TField("D", "CC_Id"))

@@ -18,7 +18,7 @@ Public Class TRepExp_CompraServicioDomicilio
     Protected Overrides Sub Generar_Query()
         ' Line subtotal is billed quantity times unit price, e.g. 3 × 1500 = 4500; Monto sums
         ' these per row of the result.
-        Dim fSubTotal = New TExpOperation(New TField("D", "Detalle_Facturar"), OperacionExp.Multiplicar, New TField("D", "Detalle_Precio_Unit"))
+        Dim fSubTotal = New TExpOperation(New TField("D", "Detalle_Facturar"), OperacionExp.Mult, New TField("D", "Detalle_Precio_Unit"))
         With _Query
             .Selected(New TField("E", "Ubicacion_Id"))
             .Selected(New TField("U", "Ubicacion_Nombre"))
@@ -47,8 +47,8 @@ Public Class TRepExp_CompraServicioDomicilio
             .Where(New TField("E", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Param.CallCenter))
             ' The quotes are part of the value, unlike the numeric parameters above.
             .Where(New TField("E", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("'T'"))
-            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Orden_Fec_Terminada"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Detail rows must match on company, call center and order; dropping a key would mix
             ' lines from other companies' orders.
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))

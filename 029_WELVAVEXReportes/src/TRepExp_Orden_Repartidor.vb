@@ -73,14 +73,14 @@ Public Class TRepExp_Orden_Repartidor
 
             ' "0" means all drivers, as in the payment report.
             If (_Param.Repartidores <> "0") Then
-                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.In, New TConjunto(_Param.Repartidores))
+                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.En, New TConjunto(_Param.Repartidores))
             End If
 
             ' Filters on Entrega_Fec_Actualizacion, not on Entrega_Fec_Monto as the payment
             ' report does, so the two reports can pick different payments for the same range.
             ' Both bounds are inclusive and compared as yyyymmdd text.
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -133,11 +133,11 @@ Public Class TRepExp_Orden_Repartidor
             ' Keep these filters in step with SqlEntrega, or the two halves of the union cover
             ' different drivers or dates.
             If (_Param.Repartidores <> "0") Then
-                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.In, New TConjunto(_Param.Repartidores))
+                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.En, New TConjunto(_Param.Repartidores))
             End If
 
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Actualizacion"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 

@@ -35,13 +35,13 @@ Public Class TRepExp_Pago_Repartidor
             ' A value of "0" means all drivers. Any other value goes to TConjunto as the set
             ' of driver ids to keep.
             If (_Param.Repartidores <> "0") Then
-                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.In, New TConjunto(_Param.Repartidores))
+                .Where(New TField("A", "Repartidor_id"), OperadoresFiltros.En, New TConjunto(_Param.Repartidores))
             End If
 
             ' Dates are compared as yyyymmdd text with both bounds inclusive. The time of day
             ' is dropped, so a payment at any hour of the end date still matches.
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Monto"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Monto"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Monto"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Entrega_Fec_Monto"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 

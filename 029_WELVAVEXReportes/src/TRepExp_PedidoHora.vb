@@ -19,7 +19,7 @@ Public Class TRepExp_PedidoHora
             .Selected(New TField("C", "CC_Nombre"))
             ' Hour of the registration time, 0 to 23; orders from different days share the same
             ' hour bucket.
-            .Selected(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.Hora, "Hora"))
+            .Selected(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.HH, "Hora"))
             .Selected(New TCount(New TField("*"), "Pedidos"))
             .Selected(New TSum(New TField("O", "Orden_Total"), "Venta"))
 
@@ -29,8 +29,8 @@ Public Class TRepExp_PedidoHora
             .Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("O", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Param.CallCenter))
             ' Filters on registration time, not completion time, with both ends inclusive.
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("O", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("'T'"))
 
             .Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))

@@ -27,8 +27,8 @@ Public Class TRepExp_PedidoPospuesto
             .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Param.CallCenter))
             ' Status comes from the parameters here instead of a fixed completed status.
             .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
-            .Where(New TField("A", "Orden_Inicio_Registro"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Orden_Inicio_Registro"), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Orden_Inicio_Registro"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Orden_Inicio_Registro"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
     End Sub
 #End Region

@@ -21,7 +21,7 @@ Public Class TRepExp_PedidoZona
             .Selected(New TField("C", "CC_Nombre"))
             .Selected(New TField("Z", "Zona_Id"))
             .Selected(New TField("Z", "Zona_Descripcion"))
-            .Selected(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.Hour, "Hora"))
+            .Selected(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.HH, "Hora"))
             .Selected(New TCount(New TField("*"), "Pedidos"))
             .Selected(New TSum(New TField("O", "Orden_Total"), "Venta"))
 
@@ -33,8 +33,8 @@ Public Class TRepExp_PedidoZona
             .Where(New TField("O", "CC_Id"), OperadoresFiltros.Igual, New TValue(_Param.CallCenter))
             ' Both date bounds are inclusive, so orders registered exactly at Fecha_Inicio or
             ' Fecha_Fin are counted.
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("O", "Orden_Inicio_Registro"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("O", "Estatus_Id"), OperadoresFiltros.Igual, New TValue("'T'"))
 
             ' Zones are keyed by company, call center and zone together; joining on Zona_Id alone
@@ -51,7 +51,7 @@ Public Class TRepExp_PedidoZona
             .OrdenBy("Z", "Zona_Descripcion", TipoOrden.Ascendente)
             ' Uses the same hour expression as the selected Hora column, so rows sort by hour
             ' within each zone.
-            .OrdenBy(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.Hour, "Hora"), TipoOrden.Ascendente)
+            .OrdenBy(New TDatePart(New TField("O", "Orden_Inicio_Registro"), PartOfDate.HH, "Hora"), TipoOrden.Ascendente)
         End With
     End Sub
 

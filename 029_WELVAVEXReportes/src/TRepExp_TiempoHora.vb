@@ -24,10 +24,10 @@ Public Class TRepExp_TiempoHora
             .SpName = "Exp_Rep_Tiempos_x_Hora"
             ' Parameters carry no names, so this order must match the procedure's order: company,
             ' call center, start date, end date.
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.CallCenter), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+            .Param(New TValue(_Param.CallCenter), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
         End With
     End Sub
 

@@ -22,10 +22,10 @@ Public Class TRepExp_artidorHora
         _Store_Procedure.SpName = "Rep_Exp_Repartidor_Hora"
         ' Keep these four values in the order the procedure declares its parameters. There is
         ' no driver filter here; the call center narrows the result instead.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.CallCenter), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.SC)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.SC)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CallCenter), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
 
     End Sub
 

@@ -93,24 +93,24 @@ Public Class TRepFactVentasPorVendedor
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
 
             'Sucursales
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             'Fecha Inicial y Final
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.mayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 
             ' The invoice date is compared as year-month-day text, so its time of day is
             ' dropped and every invoice on the end date passes.
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.menorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' An empty item list adds no filter, so all items are reported. Branches and
             ' salespeople are always filtered.
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
             End If
 
             'Vendedor
-            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Vendedores))
+            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
 
         End With
 
@@ -158,23 +158,23 @@ Public Class TRepFactVentasPorVendedor
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
 
             'Sucursales
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             'Fecha Inicial y Final
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.mayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
 
             ' Tickets keep their date in a column named Factura_Fecha and are filtered by it
             ' the same way as invoices.
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.menorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
             End If
 
 
             'Vendedor
-            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Vendedores))
+            .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
 
         End With
 

@@ -37,25 +37,25 @@ Public Class TRepFact_ApartadosAVencer
             .From(New TFrom("Apartado", "A", True))
             .From(New TFrom("Cliente", "C", True))
 
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Ig, New TField("E", "Emp_ID"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
             ' The branch set filters the layaway's branch. The Suc_ID join below ties the branch
             ' row to it.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Incl, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Ig, New TField("S", "Emp_ID"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.IgNo, New TValue(0))
-            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Ig, New TField("S", "Suc_ID"))
-            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Ig, New TValue("PE"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
+            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
+            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
             ' The date range applies to Apdo_Vencimiento, inclusive at both ends. The ordering
             ' still uses Apdo_Fecha.
-            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.Corta), OperadoresFiltros.May_o_Ig, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.Corta), OperadoresFiltros.Men_o_Ig, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Ig, New TField("A", "Emp_ID"))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Ig, New TField("A", "Cliente_Id"))
+            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
             ' Customer bounds are inclusive and apply to C.Cliente_Id, which equals the layaway's
             ' customer by the join above.
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.May_o_Ig, New TField(CStr(_Param.Valor_Minimo)))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Men_o_Ig, New TField(CStr(_Param.Valor_Maximo)))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TField(CStr(_Param.Valor_Minimo)))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TField(CStr(_Param.Valor_Maximo)))
 
             .OrdenBy("A", "Apdo_Fecha", TipoOrden.Ascendente)
 

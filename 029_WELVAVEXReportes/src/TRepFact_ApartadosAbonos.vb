@@ -48,34 +48,34 @@ Public Class TRepFact_ApartadosAbonos
             .From(New TFrom("Cliente", "C", True))
             .From(New TFrom("Recibo", "F", True))
 
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Incl, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Ig, New TField("S", "Emp_ID"))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             ' Rows whose TipoDoc_id is 0 are left out. The other two reports apply the same rule.
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.IgNo, New TValue(0))
-            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Ig, New TField("S", "Suc_ID"))
-            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Ig, New TField("A", "Emp_ID"))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Ig, New TField("A", "Cliente_Id"))
-            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Ig, New TField("F", "Cliente_Id"))
-            .Where(New TField("F", "Emp_ID"), OperadoresFiltros.Ig, New TField("A", "Emp_ID"))
-            .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Ig, New TField("A", "Suc_Id"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
+            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
+            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
+            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("F", "Cliente_Id"))
+            .Where(New TField("F", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             ' A receipt belongs to a layaway when company, branch and customer match and its
             ' Documento_ID equals the layaway's Factura_Id.
-            .Where(New TField("F", "Documento_ID"), OperadoresFiltros.Ig, New TField("A", "Factura_Id"))
+            .Where(New TField("F", "Documento_ID"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
             ' Both customer bounds are inclusive.
-            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.May_o_Ig, New TField(CStr(_Param.Valor_Minimo)))
-            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Men_o_Ig, New TField(CStr(_Param.Valor_Maximo)))
+            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TField(CStr(_Param.Valor_Minimo)))
+            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TField(CStr(_Param.Valor_Maximo)))
             ' The layaway-number range is skipped only when both bounds are -1. If only one is -1,
             ' both conditions still apply; min -1 and max 50 gives -1 <= Factura_Id <= 50. Because
             ' And evaluates both sides, a non-numeric bound makes CDbl throw.
             If Not (CDbl(_Param.Valor_Minimo_Apartado) = -1 And CDbl(_Param.Valor_Maximo_Apartado) = -1) Then
-                .Where(New TField("A", "Factura_Id"), OperadoresFiltros.May_o_Ig, New TField(_Param.Valor_Minimo_Apartado))
-                .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Men_o_Ig, New TField(_Param.Valor_Maximo_Apartado))
+                .Where(New TField("A", "Factura_Id"), OperadoresFiltros.MayorOIgual, New TField(_Param.Valor_Minimo_Apartado))
+                .Where(New TField("A", "Factura_Id"), OperadoresFiltros.MenorOIgual, New TField(_Param.Valor_Maximo_Apartado))
             End If
             ' Both bounds on the layaway date are inclusive and are compared through the short
             ' date format.
-            .Where(New TDateTOString(New TField("A", "Apdo_Fecha"), FormatoFechas.Corta), OperadoresFiltros.May_o_Ig, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Apdo_Fecha"), FormatoFechas.Corta), OperadoresFiltros.Men_o_Ig, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Apdo_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Apdo_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .OrdenBy("A", "Apdo_Fecha", TipoOrden.Ascendente)
 

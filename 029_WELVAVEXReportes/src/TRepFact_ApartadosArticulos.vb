@@ -44,27 +44,27 @@ Public Class TRepFact_ApartadosArticulos
             .From(New TFrom("Apartado_Detalle", "D", True))
             .From(New TFrom("Articulo_Info", "AR", True))
 
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Ig, New TField("E", "Emp_ID"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Incl, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Ig, New TField("S", "Emp_ID"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.IgNo, New TValue(0))
-            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Ig, New TField("S", "Suc_ID"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
+            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             ' Only layaways in state "PE" are listed.
-            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Ig, New TValue("PE"))
-            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Ig, New TField("A", "Emp_ID"))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Ig, New TField("A", "Cliente_Id"))
+            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
+            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
             ' The detail is matched on company, branch, register, layaway number and document
             ' type. Leaving any of these out could pull in lines from another layaway that shares
             ' the same Factura_Id.
-            .Where(New TField("D", "Emp_ID"), OperadoresFiltros.Ig, New TField("A", "Emp_ID"))
-            .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Ig, New TField("A", "Suc_Id"))
-            .Where(New TField("D", "Caja_Id"), OperadoresFiltros.Ig, New TField("A", "Caja_Id"))
-            .Where(New TField("D", "Factura_Id"), OperadoresFiltros.Ig, New TField("A", "Factura_Id"))
-            .Where(New TField("D", "TipoDoc_id"), OperadoresFiltros.Ig, New TField("A", "TipoDoc_id"))
+            .Where(New TField("D", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("D", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+            .Where(New TField("D", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
+            .Where(New TField("D", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
             ' Article info is keyed per company, so the company must match as well as the article.
-            .Where(New TField("AR", "Emp_Id"), OperadoresFiltros.Ig, New TField("D", "Emp_Id"))
-            .Where(New TField("AR", "Articulo_Id"), OperadoresFiltros.Ig, New TField("D", "Articulo_Id"))
+            .Where(New TField("AR", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("AR", "Articulo_Id"), OperadoresFiltros.Igual, New TField("D", "Articulo_Id"))
 
             .OrdenBy("A", "Apdo_Fecha", TipoOrden.Ascendente)
 

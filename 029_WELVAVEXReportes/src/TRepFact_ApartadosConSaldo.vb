@@ -45,23 +45,23 @@ Public Class TRepFact_ApartadosConSaldo
             .From(New TFrom("Cliente", "C", True))
 
 
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual_, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_ID"), OperadoresFiltros._Igual_, New TField("E", "Emp_ID"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros._In_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual_, New TField("S", "Emp_ID"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
 
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Diferente_, New TValue(0))
-            .Where(New TField("A", "Suc_ID"), OperadoresFiltros._Igual_, New TField("S", "Suc_ID"))
-            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros._Igual_, New TValue("PE"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
+            .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
+            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
 
-            .Where(New TField("C", "Emp_ID"), OperadoresFiltros._Igual_, New TField("A", "Emp_ID"))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Igual_, New TField("A", "Cliente_Id"))
+            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
             ' Both bounds are inclusive, so a client whose id equals either bound is listed.
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Mayor_Igual_, New TField(_Param.Valor_Minimo))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Menor_Igual_, New TField(_Param.Valor_Maximo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TField(_Param.Valor_Minimo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TField(_Param.Valor_Maximo))
 
 
             .OrdenBy("A", "Apdo_Fecha")

@@ -45,26 +45,26 @@ Public Class TRepFact_ApartadosVencidos
             _Query.From(New TFrom("Apartado", "A", True))
             _Query.From(New TFrom("Cliente", "C", True))
 
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual_, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_ID"), OperadoresFiltros._Igual_, New TField("E", "Emp_ID"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros._In_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TField("A", "Emp_ID"), OperadoresFiltros._Igual_, New TField("S", "Emp_ID"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Diferente_, New TValue(0))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual_, New TField("S", "Suc_Id"))
-            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros._Igual_, New TValue("PE"))
+            .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("A", "Apdo_Estado"), OperadoresFiltros.Igual, New TValue("PE"))
 
-            ' The due date is turned into text with FormatoFechas.AMD_Guiones and compared as
+            ' The due date is turned into text with FormatoFechas.YYYYMMdd and compared as
             ' text. Fecha_Inicio must use that same format for the order to hold. A due date equal
             ' to Fecha_Inicio is not listed.
-            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.AMD_Guiones), OperadoresFiltros._Menor_, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Apdo_Vencimiento"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Inicio))
 
 
-            .Where(New TField("C", "Emp_ID"), OperadoresFiltros._Igual_, New TField("A", "Emp_ID"))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Igual_, New TField("A", "Cliente_Id"))
+            .Where(New TField("C", "Emp_ID"), OperadoresFiltros.Igual, New TField("A", "Emp_ID"))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))
 
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Mayor_Igual_, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros._Menor_Igual_, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
 
             .OrdenBy("A", "Apdo_Fecha")

@@ -40,16 +40,16 @@ Public Class TRepFact_ArticulosListadePrecios
             ' it through to the customer, header, detail and article rows.
             .Where(New TField("PC", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-            .Where(New TField("PC", "Cliente_id"), OperadoresFiltros.MayorQue_o_Igual, New TConjunto(_Param.Valor_Minimo))
-            .Where(New TField("PC", "Cliente_id"), OperadoresFiltros.MenorQue_o_Igual, New TConjunto(_Param.Valor_Maximo))
+            .Where(New TField("PC", "Cliente_id"), OperadoresFiltros.MayorOIgual, New TConjunto(_Param.Valor_Minimo))
+            .Where(New TField("PC", "Cliente_id"), OperadoresFiltros.MenorOIgual, New TConjunto(_Param.Valor_Maximo))
 
-            .Where(New TField("PE", "ListaP_id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Lista_Precios))
+            .Where(New TField("PE", "ListaP_id"), OperadoresFiltros.En, New TConjunto(_Param.Lista_Precios))
 
             ' Both list dates pass through FechaJuliana before they are compared, so Fecha_Inicio
             ' and Fecha_Fin must use that same form. A list passes only if it starts on or after
             ' Fecha_Inicio and ends on or before Fecha_Fin.
-            .Where(New TDateTOString(New TField("PE", "ListaP_Desde"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorQue_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("PE", "ListaP_Hasta"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorQue_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("PE", "ListaP_Desde"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("PE", "ListaP_Hasta"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("PC", "Emp_Id"))
             .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("PC", "Cliente_Id"))
@@ -63,15 +63,15 @@ Public Class TRepFact_ArticulosListadePrecios
             ' Every join pairs Emp_id along with the key, so rows from another company that share
             ' an ID do not match.
             .Where(New TField("PD", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("PD", "Articulo_Id"), OperadoresFiltros.Contenido, New TField("A", "Articulo_Id"))
+            .Where(New TField("PD", "Articulo_Id"), OperadoresFiltros.En, New TField("A", "Articulo_Id"))
 
             If (_Param.TodosArticulos = False) Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Rows come grouped by list, then by article ID.
-            .OrdenBy("PE", "ListaP_id", TipoOrden.ACENDENTE)
-            .OrdenBy("A", "Articulo_Id", TipoOrden.ACENDENTE)
+            .OrdenBy("PE", "ListaP_id", TipoOrden.Ascendente)
+            .OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)
 
         End With
 

@@ -32,24 +32,24 @@ Public Class TRepFact_CF_Acciones_Otorgadas
             .From(New AccesoDatos.TFrom("Cliente_Frecuente_Sorteo_Detalle", "D", True))
             .From(New AccesoDatos.TFrom("Cliente_Frecuente_Tarjeta", "T", True))
 
-            .Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Param.Empresa))
 
-            .Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("E", "Emp_Id"))
-            .Where(New AccesoDatos.TField("C", "CF_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.CF))
+            .Where(New AccesoDatos.TField("C", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("E", "Emp_Id"))
+            .Where(New AccesoDatos.TField("C", "CF_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.CF))
 
-            .Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Emp_Id"))
-            .Where(New AccesoDatos.TField("F", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "CF_Id"))
-            .Where(New AccesoDatos.TField("F", "Sorteo_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.CF_Sorteos))
+            .Where(New AccesoDatos.TField("F", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_Id"))
+            .Where(New AccesoDatos.TField("F", "CF_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "CF_Id"))
+            .Where(New AccesoDatos.TField("F", "Sorteo_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.CF_Sorteos))
 
-            .Where(New AccesoDatos.TField("D", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "Emp_Id"))
-            .Where(New AccesoDatos.TField("D", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "CF_Id"))
-            .Where(New AccesoDatos.TField("D", "Sorteo_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("F", "Sorteo_Id"))
-            .Where(New AccesoDatos.TField("D", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros._Mayor, New AccesoDatos.TValue(""))
-            .Where(New AccesoDatos.TField("D", "Detalle_Accion"), AccesoDatos.OperadoresFiltros._Distinto, New AccesoDatos.TValue(0))
+            .Where(New AccesoDatos.TField("D", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Emp_Id"))
+            .Where(New AccesoDatos.TField("D", "CF_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "CF_Id"))
+            .Where(New AccesoDatos.TField("D", "Sorteo_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("F", "Sorteo_Id"))
+            .Where(New AccesoDatos.TField("D", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros.Mayor, New AccesoDatos.TValue(""))
+            .Where(New AccesoDatos.TField("D", "Detalle_Accion"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
 
-            .Where(New AccesoDatos.TField("T", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "Emp_Id"))
-            .Where(New AccesoDatos.TField("T", "CF_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "CF_Id"))
-            .Where(New AccesoDatos.TField("T", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("D", "CF_Tarjeta_Id"))
+            .Where(New AccesoDatos.TField("T", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "Emp_Id"))
+            .Where(New AccesoDatos.TField("T", "CF_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "CF_Id"))
+            .Where(New AccesoDatos.TField("T", "CF_Tarjeta_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("D", "CF_Tarjeta_Id"))
 
         End With
 

@@ -105,7 +105,7 @@ Public Class TRepFact_CatalogoTienda
             .From(JnCaj)
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
             ' Only the branches listed in _Param.Sucursales are reported.
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.incluidoen, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .OrdenBy("S", "Suc_Id", TipoOrden.Ascendente)
         End With
     End Sub

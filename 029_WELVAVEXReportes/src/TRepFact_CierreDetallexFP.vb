@@ -44,12 +44,12 @@ Public Class TRepFact_CierreDetallexFP
             ' The constant columns below always hold 0 (or an empty string) in this report. The
             ' casts to decimal give the columns a decimal type and not an integer one.
             .Selected(New TValue("", "Cierre_Deposito"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_Subtotal"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_DescuentoTotal"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_ImpuestoTotal"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_Gasto"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_Total"))
-            .Selected(New TCast(New TValue(0), TypeField.Decimals, "Cierre_GastoTotal"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_Subtotal"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_DescuentoTotal"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_ImpuestoTotal"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_Gasto"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_Total"))
+            .Selected(New TCast(New TValue(0), TypeField.Float, "Cierre_GastoTotal"))
             .Selected(New TField("CI", "Cierre_Ret_NotaCredito", "Cierre_Ret_NotaCredito"))
             .Selected(New TField("CI", "Cierre_Devoluciones_Credito", "Cierre_Devoluciones_credito"))
 
@@ -65,13 +65,13 @@ Public Class TRepFact_CierreDetallexFP
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Igual, New TField("CI", "Suc_Id"))
             ' Limits the report to the selected branches. An empty branch list can match no
             ' closing.
-            .Where(New TField("CI", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("CI", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both the date and the parameter are compared as year-month-day strings, so the
             ' string order follows the date order. Fecha_Inicio and Fecha_Fin must use the same
             ' format. Both bounds are inclusive and the time of day is dropped, so any closing
             ' opened on Fecha_Fin is included.
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Rows come out grouped by branch name for the report layout.
             .OrdenBy("S", "Suc_Nombre")
@@ -153,11 +153,11 @@ Public Class TRepFact_CierreDetallexFP
         Fac.Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("CI", "Suc_Id"))
         Fac.Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Igual, New TField("CI", "Caja_Id"))
         Fac.Where(New TField("FE", "Cierre_Id"), OperadoresFiltros.Igual, New TField("CI", "Cierre_Id"))
-        Fac.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+        Fac.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
         ' Documents are chosen by the opening date of their closing, not by their own date. A
         ' document is listed with the closing it belongs to.
-        Fac.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-        Fac.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+        Fac.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        Fac.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         '--== QUERY PARA LA CAJA
 
@@ -186,9 +186,9 @@ Public Class TRepFact_CierreDetallexFP
         Tic.Where(New TField("TE", "Suc_Id"), OperadoresFiltros.Igual, New TField("CI", "Suc_Id"))
         Tic.Where(New TField("TE", "Caja_Id"), OperadoresFiltros.Igual, New TField("CI", "Caja_Id"))
         Tic.Where(New TField("TE", "Cierre_Id"), OperadoresFiltros.Igual, New TField("CI", "Cierre_Id"))
-        Tic.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-        Tic.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-        Tic.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+        Tic.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+        Tic.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        Tic.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         ''--== QUERY RECIBO
         Recc.Selected(New TConcat(New TValue("REC"), New TNumDocumento("RE", "Suc_id", "RE", "Caja_id", "RE", "Recibo_id"), "Documento", " - "))
@@ -205,7 +205,7 @@ Public Class TRepFact_CierreDetallexFP
         Recc.Selected(New TField("RE", "Recibo_FP_Monedero", "Monedero"))
         Recc.Selected(New TField("RE", "Recibo_FP_NotaCredito", "NC"))
         Recc.Selected(New TField("RE", "Recibo_FP_Cupon", "Cupon"))
-        Recc.Selected(New TCast(New TValue(0D), TypeField.Numerico, "Puntos"))
+        Recc.Selected(New TCast(New TValue(0D), TypeField.Float, "Puntos"))
         Recc.Selected(New TValue(0, "CoPago"))
 
         Recc.From(New TFrom("Recibo", "RE", True))
@@ -216,9 +216,9 @@ Public Class TRepFact_CierreDetallexFP
         Recc.Where(New TField("RE", "Suc_Id"), OperadoresFiltros.Igual, New TField("CI", "Suc_Id"))
         Recc.Where(New TField("RE", "Caja_Id"), OperadoresFiltros.Igual, New TField("CI", "Caja_Id"))
         Recc.Where(New TField("RE", "Cierre_Id"), OperadoresFiltros.Igual, New TField("CI", "Cierre_Id"))
-        Recc.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-        Recc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-        Recc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+        Recc.Where(New TField("CI", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+        Recc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        Recc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         ''--== QUERY RECIBO cxc
 
@@ -255,15 +255,15 @@ Public Class TRepFact_CierreDetallexFP
         Rec_Cxc.Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
         ' In this query the branch list and company are checked on Sucursal. They reach
         ' Caja_Cierre through the joins below.
-        Rec_Cxc.Where(New TField("S", "Suc_id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+        Rec_Cxc.Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
         Rec_Cxc.Where(New TField("CI", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
         Rec_Cxc.Where(New TField("CI", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
         ' Closings with a zero register or closing id are left out. Receipts tied to no real
         ' closing cannot join through them.
-        Rec_Cxc.Where(New TField("CI", "Caja_id"), OperadoresFiltros.Distinto, New TValue(0))
-        Rec_Cxc.Where(New TField("CI", "Cierre_id"), OperadoresFiltros.Distinto, New TValue(0))
-        Rec_Cxc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-        Rec_Cxc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.AAAAxMMxDD), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+        Rec_Cxc.Where(New TField("CI", "Caja_id"), OperadoresFiltros.Diferente, New TValue(0))
+        Rec_Cxc.Where(New TField("CI", "Cierre_id"), OperadoresFiltros.Diferente, New TValue(0))
+        Rec_Cxc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        Rec_Cxc.Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Apertura"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         ' Receipt rows are matched on the branch's Cadena_Id, not on Emp_Id, so these receipts are
         ' looked up under the chain id.

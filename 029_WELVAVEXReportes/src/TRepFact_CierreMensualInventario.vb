@@ -30,13 +30,13 @@ Public Class TRepFact_CierreMensualInventario
             .From(New TFrom("Estadistica_Valuacion_Inventario", "E", True))
             .From(New TFrom("Articulo_info", "A", True)) ' Se agrega Articulo_info 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Periodo_id"), OperadoresFiltros.Igual, New TValue(_Param.Periodo))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Categorias))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             ' An empty article list adds no article filter, so every article in the chosen
             ' categories is listed.
             If _Param.Articulos <> "" Then
-                .Where(New TField("E", "Articulo_id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Articulos))
+                .Where(New TField("E", "Articulo_id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Cantidad_Existencia sets how stock is compared with zero: 0 less, 1 greater, 2 less
@@ -44,9 +44,9 @@ Public Class TRepFact_CierreMensualInventario
             ' no stock filter.
             Select Case _Param.Cantidad_Existencia
                 Case 0 ' Menor que
-                    .Where(New TField("E", "Estadistica_Existencia"), OperadoresFiltros.MenorQue, New TValue("0"))
+                    .Where(New TField("E", "Estadistica_Existencia"), OperadoresFiltros.Menor, New TValue("0"))
                 Case 1 'Mayor  que
-                    .Where(New TField("E", "Estadistica_Existencia"), OperadoresFiltros.MayorQue, New TValue("0"))
+                    .Where(New TField("E", "Estadistica_Existencia"), OperadoresFiltros.Mayor, New TValue("0"))
                 Case 2 'Menor  o igual que
                     .Where(New TField("E", "Estadistica_Existencia"), OperadoresFiltros.MenorOIgual, New TValue("0"))
                 Case 3 'Mayor o igual que

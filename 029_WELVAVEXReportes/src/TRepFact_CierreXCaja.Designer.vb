@@ -14,11 +14,11 @@ Public Class TRepFact_CierreXCaja
         _Store_Procedure.Clear()
         _Store_Procedure.SpName = "Rep_Caja_Cierre_x_Cierre"
         _Store_Procedure.ResultData = True
-        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Empresa), AccesoDatos.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New AccesoDatos.TConjuntoString(_Param.Sucursales), AccesoDatos.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Inicio), AccesoDatos.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Fin), AccesoDatos.TTipoParamSP._Entrada)
-        _Store_Procedure.Param(New AccesoDatos.TValue("CAJA"), AccesoDatos.TTipoParamSP._Entrada)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Empresa), AccesoDatos.TTipoParamSP.Input)
+        _Store_Procedure.Param(New AccesoDatos.TConjuntoString(_Param.Sucursales), AccesoDatos.TTipoParamSP.Input)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Inicio), AccesoDatos.TTipoParamSP.Input)
+        _Store_Procedure.Param(New AccesoDatos.TValue(_Param.Fecha_Fin), AccesoDatos.TTipoParamSP.Input)
+        _Store_Procedure.Param(New AccesoDatos.TValue("CAJA"), AccesoDatos.TTipoParamSP.Input)
 
     End Sub
 

@@ -35,11 +35,11 @@ Public Class TRepFact_CierreXCajero
 
 
         ' The parameters carry no names, so this order is what the procedure receives.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue("CAJERO"), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue("CAJERO"), TTipoParamSP.Input)
 
     End Sub
 #End Region

@@ -38,25 +38,25 @@ Public Class TRepFact_CierreXCajero_FaltanteSobrante
         'SUBSELECT OTRAS FORMAS DE PAGO
         Dim FormasPagoOtros As New TExpOperation(
                  New TSum(New TField("CI", "Cierre_FP_Efectivo")),
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_FP_Tarjeta"))
                  )
 
         FormasPagoOtros = New TExpOperation(
               FormasPagoOtros,
-              OperacionExp.Mas,
+              OperacionExp.Suma,
               New TSum(New TField("CI", "Cierre_FP_Cheque"))
               )
 
         FormasPagoOtros = New TExpOperation(
               FormasPagoOtros,
-              OperacionExp.Mas,
+              OperacionExp.Suma,
               New TSum(New TField("CI", "Cierre_FP_Cupon"))
               )
 
         FormasPagoOtros = New TExpOperation(
               FormasPagoOtros,
-              OperacionExp.Mas,
+              OperacionExp.Suma,
               New TSum(New TField("CI", "Cierre_FP_Monedero"))
               )
 
@@ -64,51 +64,51 @@ Public Class TRepFact_CierreXCajero_FaltanteSobrante
         ' since it is in the drawer without being a sale.
         FormasPagoOtros = New TExpOperation(
               FormasPagoOtros,
-              OperacionExp.Mas,
+              OperacionExp.Suma,
               New TSum(New TField("CI", "Cierre_Monto_Apertura_Efect"))
         )
 
         FormasPagoOtros = New TExpOperation(
               FormasPagoOtros,
-              OperacionExp.Mas,
+              OperacionExp.Suma,
               New TSum(New TField("CI", "Cierre_FP_NotaCredito"))
               )
 
         'SUBSELECT RETIROS OTRAS FORMAS DE PAGO
         Dim RetOtrosFP As New TExpOperation(
                  New TSum(New TField("CI", "Cierre_Ret_Efectivo")),
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_Ret_Tarjeta"))
                  )
 
         RetOtrosFP = New TExpOperation(
                  RetOtrosFP,
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_Ret_Cheque"))
                  )
 
         RetOtrosFP = New TExpOperation(
                  RetOtrosFP,
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_Ret_Cupon"))
                  )
 
         RetOtrosFP = New TExpOperation(
                  RetOtrosFP,
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_Ret_Monedero"))
                  )
 
         RetOtrosFP = New TExpOperation(
                  RetOtrosFP,
-                 OperacionExp.Mas,
+                 OperacionExp.Suma,
                  New TSum(New TField("CI", "Cierre_Ret_NotaCredito"))
                  )
 
         'SUBSELECT FALTANTES SOBRANTES
         Dim vFaltanteSobrante As New TExpOperation(
                  RetOtrosFP,
-                 OperacionExp.Menos,
+                 OperacionExp.Resta,
                     FormasPagoOtros
                  )
 
@@ -165,9 +165,9 @@ Public Class TRepFact_CierreXCajero_FaltanteSobrante
             ' Only branches are filtered by company. Registers and shifts follow through the
             ' equalities below.
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Contenido_en, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.dd_MM_yyyy), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.dd_MM_yyyy), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' The tables are only listed in From, and they are joined by these equalities.
             ' Dropping any of them multiplies rows across companies, branches or registers and
             ' inflates every sum.

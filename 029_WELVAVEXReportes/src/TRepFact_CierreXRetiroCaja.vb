@@ -43,8 +43,8 @@ Public Class TRepFact_CierreXRetiroCaja
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The date is compared as yyyyMMdd text, so the time of day is ignored and the start
             ' and end days both count in full.
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             '-----------------------------------------------------
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))

@@ -53,7 +53,7 @@ Public Class TRepFact_CierreXRetiroCajero
             '----------------------------------------------
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is strict against the day after Fecha_Fin, so every withdrawal on
             ' the end day is included whatever its time.
             .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), WELVAVEX.AccesoDatos.FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))

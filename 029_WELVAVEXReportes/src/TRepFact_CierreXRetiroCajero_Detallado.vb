@@ -59,9 +59,9 @@ Public Class TRepFact_CierreXRetiroCajero_Detallado
             .From(New TFrom("Caja_Cierre", "CI", True))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end bound is the day after Fecha_Fin, compared with less than, so the whole end
             ' day is included. For a range of 1 to 31 March, the filter is before 1 April.
             ' TRepFact_CierreXRetiroSucursal instead uses less than or equal to Fecha_Fin.

@@ -38,13 +38,13 @@ Public Class TRepFact_CierreXRetiroSucursal
 
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end bound is less than or equal to Fecha_Fin, while the detailed report uses
             ' less than Fecha_Fin plus one day. Keep this in mind when comparing totals between
             ' the two reports.
-            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("R", "Retiro_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Withdrawals link to the branch by company and branch only, so the Caja and
             ' Seg_Usuario tables are not needed here.

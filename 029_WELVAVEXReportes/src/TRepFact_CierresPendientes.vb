@@ -31,7 +31,7 @@ Public Class TRepFact_CierresPendientes
             .From(New WELVAVEX.AccesoDatos.TFrom("Seg_Usuario", "SU", True))
 
             .Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), , New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-            .Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
             ' Any state other than "CLOSE" counts as pending.
             .Where(New WELVAVEX.AccesoDatos.TField("CC", "Cierre_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Diferente, New WELVAVEX.AccesoDatos.TValue("CLOSE"))
 

@@ -15,7 +15,7 @@ Public Class TRepFact_ClientesAtendidosXSucursal
             .Selected(New AccesoDatos.TField("S", "Suc_Nombre", "Sucursal_Nombre"))
             ' Converting to a YYYYMMDD string and back drops the time of day, so invoices from the
             ' same day share one Fecha value.
-            .Selected(New AccesoDatos.TStringTODate(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas._YYYYMMDD, ""), "Fecha"))
+            .Selected(New AccesoDatos.TStringTODate(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas.YYYYMMdd, ""), "Fecha"))
             ' The Distinct in the alias makes a customer with several invoices count once.
             .Selected(New AccesoDatos.TCount(New AccesoDatos.TField("Distinct E", "Cliente_Id"), "Clientes"))
             .Selected(New AccesoDatos.TSum(New AccesoDatos.TField("E", "Factura_articulos"), "Articulos"))
@@ -27,21 +27,21 @@ Public Class TRepFact_ClientesAtendidosXSucursal
             .From(New AccesoDatos.TFrom("Factura_Encabezado", "E", True))
 
 
-            .Where(New AccesoDatos.TField("EM", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
-            .Where(New AccesoDatos.TField("S", "Suc_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.Sucursales))
-            .Where(New AccesoDatos.TField("S", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("EM", "Emp_Id"))
-            .Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("S", "Emp_Id"))
+            .Where(New AccesoDatos.TField("EM", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("S", "Suc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New AccesoDatos.TField("S", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("EM", "Emp_Id"))
+            .Where(New AccesoDatos.TField("E", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("S", "Emp_Id"))
             ' Invoices with TipoDoc_id 0 are left out of every count and sum.
-            .Where(New AccesoDatos.TField("E", "TipoDoc_id"), AccesoDatos.OperadoresFiltros._Distinto, New AccesoDatos.TValue(0))
-            .Where(New AccesoDatos.TField("E", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("S", "Suc_ID"))
+            .Where(New AccesoDatos.TField("E", "TipoDoc_id"), AccesoDatos.OperadoresFiltros.Diferente, New AccesoDatos.TValue(0))
+            .Where(New AccesoDatos.TField("E", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("S", "Suc_ID"))
             ' This range compares YYYYMMDD text, so Fecha_Inicio and Fecha_Fin must use that same
             ' format for the bounds to hold. Both ends are inclusive.
-            .Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas._YYYYMMDD), AccesoDatos.OperadoresFiltros._Mayor_Igual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
-            .Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas._YYYYMMDD), AccesoDatos.OperadoresFiltros._Menor_Igual, New AccesoDatos.TValue(_Param.Fecha_Fin))
+            .Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas.YYYYMMdd), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas.YYYYMMdd), AccesoDatos.OperadoresFiltros.MenorOIgual, New AccesoDatos.TValue(_Param.Fecha_Fin))
 
-            .OrdenBy(New AccesoDatos.TField("S", "Suc_Nombre"), AccesoDatos.TipoOrden._ASC)
+            .OrdenBy(New AccesoDatos.TField("S", "Suc_Nombre"), AccesoDatos.TipoOrden.Ascendente)
 
-            .OrdenBy(New AccesoDatos.TStringTODate(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas._YYYYMMDD, "Fecha")), AccesoDatos.TipoOrden._ASC)
+            .OrdenBy(New AccesoDatos.TStringTODate(New AccesoDatos.TDateTOString(New AccesoDatos.TField("E", "Factura_Fecha"), AccesoDatos.FormatoFechas.YYYYMMdd, "Fecha")), AccesoDatos.TipoOrden.Ascendente)
 
 
         End With

@@ -28,28 +28,28 @@ Public Class TRepFact_CobrosAdministrativos
         Dim _Join3, _join4, _join5, _join6 As TJoin
         Dim _Max As New TQuery(_Transaccion.Conexion)
 
-        _Join3 = New TJoin(TTipoJoin.Left_Join, "Monedero_Tarjetas_Bitacora_Administrativo_Detalle", "B", True)
+        _Join3 = New TJoin(TTipoJoin.Left, "Monedero_Tarjetas_Bitacora_Administrativo_Detalle", "B", True)
 
         With _Join3
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Bitacora_Id"), OperadoresFiltros.Igual, New TField("B", "Bitacora_Id"))
         End With
 
-        _join4 = New TJoin(TTipoJoin.Left_Join, "Monedero_Plan", "C", True)
+        _join4 = New TJoin(TTipoJoin.Left, "Monedero_Plan", "C", True)
 
         With _join4
             .Where(New TField("B", "Monedero_Id"), OperadoresFiltros.Igual, New TField("C", "Monedero_Id"))
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
         End With
 
-        _join5 = New TJoin(TTipoJoin.Left_Join, "Monedero_Cobro_Administrativo", "D", True)
+        _join5 = New TJoin(TTipoJoin.Left, "Monedero_Cobro_Administrativo", "D", True)
 
         With _join5
             .Where(New TField("A", "Cobro_Id"), OperadoresFiltros.Igual, New TField("D", "Cobro_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
         End With
 
-        _join6 = New TJoin(TTipoJoin.Left_Join, "Seg_Usuario", "E", True)
+        _join6 = New TJoin(TTipoJoin.Left, "Seg_Usuario", "E", True)
         With _join6
             .Where(New TField("A", "Usuario_id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
             ' In a left join this condition only decides whether a user row is attached. It never
@@ -69,8 +69,8 @@ Public Class TRepFact_CobrosAdministrativos
             .WhereOR(New TField("", "bitacora_id"), OperadoresFiltros.Igual, New TValue(_Param.Bitacora))
             .WhereOR(New TValue(_Param.Bitacora), OperadoresFiltros.Igual, New TValue(0))
 
-            .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "bitacora_fecha_ejecucion"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With _Query
@@ -91,8 +91,8 @@ Public Class TRepFact_CobrosAdministrativos
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A.Bitacora_Id"), OperadoresFiltros.En, Nothing, _Max)
             .Where(New TField("A", "Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Param.CobroAdministrativo))
-            .Where(New TField("A", "bitacora_fecha_ejecucion"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "bitacora_fecha_ejecucion"), OperadoresFiltros.Menor_y_Igual_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "bitacora_fecha_ejecucion"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "bitacora_fecha_ejecucion"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.AddDays(1)))
             ' With no aggregate selected, this grouping acts as a distinct, so detail rows that
             ' are equal in every grouped column show only once. The computed balance uses only
             ' grouped columns, as the grouping requires.

@@ -48,7 +48,7 @@ Public Class TRepFact_ComisionPago
             .From(New TFrom("Vendedor", "V", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Comision_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Comisiones))
+            .Where(New TField("A", "Comision_Id"), OperadoresFiltros.En, New TConjunto(_Param.Comisiones))
             ' Year and month are exact matches, so one run covers a single month.
             .Where(New TField("A", "ComPago_Ano"), OperadoresFiltros.Igual, New TField(_Param.Numero_Ano))
             .Where(New TField("A", "ComPago_Mes"), OperadoresFiltros.Igual, New TField(_Param.Numero_Mes))

@@ -47,14 +47,14 @@ Public Class TRepFact_CorteVentas
             '' WHERE
             ''==============================
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             ' Only document types listed in _Param.Documentos are included; the ticket query
             ' applies the same list to Ticket_Encabezado.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.Documentos))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' An invoice whose Usuario_Id has no row in Seg_Usuario drops out of the cut,
             ' since the user table is joined, not optional.
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
@@ -88,12 +88,12 @@ Public Class TRepFact_CorteVentas
             '' WHERE
             ''==============================
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.In, New TConjunto(_Param.Documentos))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("E", "Usuario_Id", TipoOrden.Ascendente)

@@ -16,7 +16,7 @@ Public Class TRepFact_CostoDeVentas
 
     Protected Overrides Sub Generar_Query()
         Dim VentaNeta As New TExpOperation(
-        New TField("E", "Estadistica_Precio_Exento"), OperacionExp.opSuma,
+        New TField("E", "Estadistica_Precio_Exento"), OperacionExp.Suma,
         New TField("E", "Estadistica_Precio_Gravado")
         )
 
@@ -26,18 +26,18 @@ Public Class TRepFact_CostoDeVentas
 
         Dim Division1 As New TExpOperation(
             VentaBruta,
-            OperacionExp.opDivision,
+            OperacionExp.Div,
             New TValue(100)
             )
         Dim Division2 As New TExpOperation(
             New TField("E", "Estadistica_Costo"),
-            OperacionExp.opDivision,
+            OperacionExp.Div,
             Division1
             )
         ' Factor is Costo / (VentaBruta / 100) / 100: with VentaBruta 450 and Costo 200, 200 /
         ' 4.5 / 100 = 0.444, then summed per branch and department.
         Dim Factor As New TExpOperation(
-            Division2, OperacionExp.opDivision, New TValue(100), "Factor"
+            Division2, OperacionExp.Div, New TValue(100), "Factor"
             )
 
         With _Query
@@ -62,20 +62,20 @@ Public Class TRepFact_CostoDeVentas
             '' WHERE
             ''==============================
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
-            .Where(New TField("D", "Depto_id"), OperadoresFiltros.In, New TConjunto(_Param.Departamentos))
+            .Where(New TField("D", "Depto_id"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("E", "Depto_Id"), OperadoresFiltros.Igual, New TField("D", "Depto_Id"))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' Date strips the time from the end parameter, so the upper bound compares as a
             ' whole day.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin.Date))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.Date))
             ' Rows with zero or negative cost are dropped, so their price, discount and tax
             ' are missing from every sum too; a department with no costed rows in the range
             ' does not appear at all.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.Mayor, New TValue(0))
 
             .OrdenBy(New TField("S", "Suc_Nombre"), TipoOrden.Ascendente)
         End With

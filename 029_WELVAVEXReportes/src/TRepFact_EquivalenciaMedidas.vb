@@ -37,16 +37,16 @@ Public Class TRepFact_EquivalenciaMedidas
             Case eTipoMedida.Peso
                 ' The weight per item is scaled by _Param.Factor here, once. This keeps Factor
                 ' out of the summed expression, as the note above explains.
-                ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Peso_Empaque"), OperacionExp.Multiplicacion, New TValue(_Param.Factor))
+                ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Peso_Empaque"), OperacionExp.Mult, New TValue(_Param.Factor))
             Case eTipoMedida.Volumen
-                ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Cubicaje_Producto"), OperacionExp.Multiplicacion, New TValue(_Param.Factor))
+                ExpresionSustitucion = New TExpOperation(New TField("A", "Articulo_Cubicaje_Producto"), OperacionExp.Mult, New TValue(_Param.Factor))
             Case Else
-                ExpresionSustitucion = New TExpOperation(New TValue(1), OperacionExp.Multiplicacion, New TValue(1))
+                ExpresionSustitucion = New TExpOperation(New TValue(1), OperacionExp.Mult, New TValue(1))
         End Select
 
         ' Built once and selected by both queries, so invoices and tickets compute
         ' Equivalencia identically.
-        Dim ExpEquivalencia As TSum = New TSum(New TExpOperation(ExpresionSustitucion, OperacionExp.Multiplicacion,
+        Dim ExpEquivalencia As TSum = New TSum(New TExpOperation(ExpresionSustitucion, OperacionExp.Mult,
                                                               New TField("FD", "Detalle_Cantidad")),
                                                               "Equivalencia")
 
@@ -89,17 +89,17 @@ Public Class TRepFact_EquivalenciaMedidas
             '///////////////////////////////////////////////////////////
             ' WHERE
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("FE", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FE", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' Header rows whose TipoDoc_Id, Caja_Id or Factura_Id is 0 are excluded.
             .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
             '///////////
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' Both bounds are inclusive, so documents dated Fecha_Inicio or Fecha_Fin are counted.
             ' The comparison is on the date rendered as a Julian-format string.
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Header and detail are matched on all five key columns. Dropping any one pairs
             ' details with the wrong document.
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TField("FD", "Emp_id"))
@@ -186,14 +186,14 @@ Public Class TRepFact_EquivalenciaMedidas
             '///////////////////////////////////////////////////////////
             ' WHERE
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("FE", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+            .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FE", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FE", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
             '///////////
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FE", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("FE", "Emp_id"), OperadoresFiltros.Igual, New TField("FD", "Emp_id"))
             .Where(New TField("FE", "Suc_Id"), OperadoresFiltros.Igual, New TField("FD", "Suc_Id"))
             .Where(New TField("FE", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("FD", "TipoDoc_Id"))
@@ -235,10 +235,10 @@ Public Class TRepFact_EquivalenciaMedidas
             .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("A", "Categoria_Id"))
             ' Ordering is declared only on the last union member. In SQL, an ORDER BY placed
             ' after the final member of a UNION sorts the combined rows.
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.Desc)
-            .OrdenBy("B", "Bodega_Nombre", TipoOrden.Desc)
-            .OrdenBy("C", "Categoria_Nombre", TipoOrden.Desc)
-            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Desc)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Descendente)
+            .OrdenBy("B", "Bodega_Nombre", TipoOrden.Descendente)
+            .OrdenBy("C", "Categoria_Nombre", TipoOrden.Descendente)
+            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Descendente)
         End With
 
         _Union = New TUnion(_Transaccion.Conexion)

@@ -27,12 +27,12 @@ Public Class TRepFact_Incidencias
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' The range is tested on the exit date, not the entry date. It is compared as yyyyMMdd
             ' text, so the parameters must use that format. Both ends are inclusive.
-            .Where(New TDateTOString(New TField("I", "Inc_Fecha_Salida"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("I", "Inc_Fecha_Salida"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("I", "Inc_Fecha_Salida"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("I", "Inc_Fecha_Salida"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("I", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("I", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
             ' Employees are matched by identifier, not by a numeric id.

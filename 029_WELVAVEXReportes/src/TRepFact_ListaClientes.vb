@@ -40,12 +40,12 @@ Public Class TRepFact_ListaClientes
             .From(New TFrom("Cliente", "C", True))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("C", "Cliente_ID"), OperadoresFiltros.MayorQue_o_Igual, New TConjunto(_Param.Valor_Minimo))
-            .Where(New TField("C", "Cliente_ID"), OperadoresFiltros.MenorQue_o_Igual, New TConjunto(_Param.Valor_Maximo))
+            .Where(New TField("C", "Cliente_ID"), OperadoresFiltros.MayorOIgual, New TConjunto(_Param.Valor_Minimo))
+            .Where(New TField("C", "Cliente_ID"), OperadoresFiltros.MenorOIgual, New TConjunto(_Param.Valor_Maximo))
 
-            .Where(New TField("C", "Tipo_id"), OperadoresFiltros.Contenido, New TConjunto(_Param.TiposDeCliente))
+            .Where(New TField("C", "Tipo_id"), OperadoresFiltros.En, New TConjunto(_Param.TiposDeCliente))
 
-            .Where(New TField("C", "Tipo_id"), OperadoresFiltros.Contenido, New TConjunto(_Param.TiposDeCliente))
+            .Where(New TField("C", "Tipo_id"), OperadoresFiltros.En, New TConjunto(_Param.TiposDeCliente))
 
             ' Joins are written as equalities in the filter. T and C are both tied to E's Emp_id,
             ' so a type from another company with the same Tipo_id cannot match.
@@ -55,8 +55,8 @@ Public Class TRepFact_ListaClientes
 
             ' Sorting by type name first keeps each type's customers together, in alphabetical
             ' order.
-            .OrdenBy(New TField("T", "Tipo_Nombre"), TipoOrden.ACENDENTE)
-            .OrdenBy(New TField("C", "Cliente_Nombre"), TipoOrden.ACENDENTE)
+            .OrdenBy(New TField("T", "Tipo_Nombre"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("C", "Cliente_Nombre"), TipoOrden.Ascendente)
 
         End With
     End Sub

@@ -31,15 +31,15 @@ Public Class TRepFact_ListadePrecios
             ' The company filter is on the list header. The Emp_Id equalities below extend it to
             ' assignments and customers.
             .Where(New TField("lpe", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("lpc", "Cliente_id"), OperadoresFiltros.MayorQue_o_Igual, New TConjunto(_Param.Valor_Minimo))
-            .Where(New TField("lpc", "Cliente_id"), OperadoresFiltros.MenorQue_o_Igual, New TConjunto(_Param.Valor_Maximo))
+            .Where(New TField("lpc", "Cliente_id"), OperadoresFiltros.MayorOIgual, New TConjunto(_Param.Valor_Minimo))
+            .Where(New TField("lpc", "Cliente_id"), OperadoresFiltros.MenorOIgual, New TConjunto(_Param.Valor_Maximo))
 
-            .Where(New TField("lpe", "ListaP_id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Lista_Precios))
+            .Where(New TField("lpe", "ListaP_id"), OperadoresFiltros.En, New TConjunto(_Param.Lista_Precios))
 
             ' A list passes only if both its start and end dates fall inside the requested window,
             ' compared after FechaJuliana conversion.
-            .Where(New TDateTOString(New TField("lpe", "ListaP_Desde"), FormatoFechas.FechaJuliana), OperadoresFiltros.MayorQue_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("lpe", "ListaP_Hasta"), FormatoFechas.FechaJuliana), OperadoresFiltros.MenorQue_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("lpe", "ListaP_Desde"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("lpe", "ListaP_Hasta"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("LPE", "Emp_Id"), OperadoresFiltros.Igual, New TField("LPC", "Emp_Id"))
             .Where(New TField("LPE", "ListaP_Id"), OperadoresFiltros.Igual, New TField("LPC", "ListaP_Id"))
@@ -49,8 +49,8 @@ Public Class TRepFact_ListadePrecios
 
 
             ' Sorting by list, then by customer ID, keeps each list's customers together.
-            .OrdenBy("lpe", "ListaP_id", TipoOrden.ACENDENTE)
-            .OrdenBy("lpc", "Cliente_id", TipoOrden.ACENDENTE)
+            .OrdenBy("lpe", "ListaP_id", TipoOrden.Ascendente)
+            .OrdenBy("lpc", "Cliente_id", TipoOrden.Ascendente)
 
         End With
 

@@ -28,14 +28,14 @@ Public Class TRepFact_MetasXSucursal
 
             ' Parameters are positional and must follow the procedure's signature in this
             ' order: empresa, sucursales, periodo, tipo.
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)                      '@Emp_Id int
-            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)          '@Suc_Filtro VARCHAR(MAX)
-            .Param(New TValue(_Param.Periodo), TTipoParamSP.Entrada)                      '@Periodo int
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)                      '@Emp_Id int
+            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)          '@Suc_Filtro VARCHAR(MAX)
+            .Param(New TValue(_Param.Periodo), TTipoParamSP.Input)                      '@Periodo int
             ' "D" requests the detailed result and "R" the summary.
             If _Param.Detallado Then
-                .Param(New TValue("D"), TTipoParamSP.Entrada)                             '@TipoR VARCHAR(1)
+                .Param(New TValue("D"), TTipoParamSP.Input)                             '@TipoR VARCHAR(1)
             Else
-                .Param(New TValue("R"), TTipoParamSP.Entrada)                             '@TipoR VARCHAR(1)
+                .Param(New TValue("R"), TTipoParamSP.Input)                             '@TipoR VARCHAR(1)
             End If
 
         End With

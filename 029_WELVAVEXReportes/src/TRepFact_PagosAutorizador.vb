@@ -38,7 +38,7 @@ Public Class TRepFact_PagosAutorizador
                             New TField("A", "Total"),
                             "Total")
         Total.AddWhen(New TValue("DA"),
-                      New TExpOperation(New TField("A", "Total"), OperacionExp.multiplicacion,
+                      New TExpOperation(New TField("A", "Total"), OperacionExp.Mult,
                       New TValue(-1))
                       )
 
@@ -76,16 +76,16 @@ Public Class TRepFact_PagosAutorizador
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
             ' Rows with document type 0 are excluded.
             .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.diferente, New TValue(0))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Register numbers are limited to the Valor_Minimo to Valor_Maximo range, both
             ' ends inclusive.
-            .Where(New TField("A", "Caja_id"), OperadoresFiltros.mayorIgual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("A", "Caja_id"), OperadoresFiltros.menorIgual, New TValue(_Param.Valor_Maximo))
-            .Where(New TField("A", "Fecha"), OperadoresFiltros.mayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Caja_id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("A", "Caja_id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("A", "Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end bound is the day after Fecha_Fin, exclusive, so payments at any time on
             ' the last day are included.
-            .Where(New TField("A", "Fecha"), OperadoresFiltros.menorque, New TValue(_Param.Fecha_Fin.AddDays(1)))
-            .Where(New TField("A", "Usuario_Autoriza"), OperadoresFiltros.contenidoEnConjunto, New TConjunto(_Param.Cajeros))
+            .Where(New TField("A", "Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Usuario_Autoriza"), OperadoresFiltros.En, New TConjunto(_Param.Cajeros))
 
 
             ' These joins are filter conditions, so a payment with no matching branch, card or

@@ -17,14 +17,14 @@ Public Class TRepFact_PromocionCupones
 
         ' With a left join, a coupon whose branch is not found stays in the report with empty
         ' emission branch, zone and city.
-        Dim RelSucursal As TJoin = New TJoin(TTipoJoin.LeftJoin, "Sucursal", "S", True)
+        Dim RelSucursal As TJoin = New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
         With RelSucursal
             .Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
         End With
 
         ' The zone is reached through S, not FDPPC, so it is empty whenever the branch is.
-        Dim RelZona As TJoin = New TJoin(TTipoJoin.LeftJoin, "Zona", "Z", True)
+        Dim RelZona As TJoin = New TJoin(TTipoJoin.Left, "Zona", "Z", True)
         With RelZona
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("Z", "Emp_Id"))
             .Where(New TField("S", "Zona_Id"), OperadoresFiltros.Igual, New TField("Z", "Zona_Id"))
@@ -32,7 +32,7 @@ Public Class TRepFact_PromocionCupones
 
 
         ' The city is matched on the branch's full Nivel1 to Nivel3 path within the same company.
-        Dim RelNivel3 As TJoin = New TJoin(TTipoJoin.LeftJoin, "Nivel3", "N3", True)
+        Dim RelNivel3 As TJoin = New TJoin(TTipoJoin.Left, "Nivel3", "N3", True)
         With RelNivel3
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("N3", "Emp_Id"))
             .Where(New TField("S", "Nivel1_id"), OperadoresFiltros.Igual, New TField("N3", "Nivel1_id"))
@@ -40,7 +40,7 @@ Public Class TRepFact_PromocionCupones
             .Where(New TField("S", "Nivel3_id"), OperadoresFiltros.Igual, New TField("N3", "Nivel3_id"))
         End With
 
-        Dim RelSeg_Usuario As TJoin = New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "SU", True)
+        Dim RelSeg_Usuario As TJoin = New TJoin(TTipoJoin.Left, "Seg_Usuario", "SU", True)
         With RelSeg_Usuario
             .Where(New TField("FDPPC", "Usuario_Id_Creacion"), OperadoresFiltros.Igual, New TField("SU", "Usuario_Id"))
         End With
@@ -48,20 +48,20 @@ Public Class TRepFact_PromocionCupones
         ' The redemption joins are left joins like the emission joins above, so every coupon
         ' reaches the report, and one not yet redeemed has empty redemption branch, zone, city
         ' and user.
-        Dim RelSucursal_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Sucursal", "SAux", True)
+        Dim RelSucursal_Aux As TJoin = New TJoin(TTipoJoin.Left, "Sucursal", "SAux", True)
         With RelSucursal_Aux
             .Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.Igual, New TField("SAux", "Emp_Id"))
             .Where(New TField("FDPPC", "Suc_Id_Redencion"), OperadoresFiltros.Igual, New TField("SAux", "Suc_Id"))
         End With
 
-        Dim RelZona_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Zona", "ZAux", True)
+        Dim RelZona_Aux As TJoin = New TJoin(TTipoJoin.Left, "Zona", "ZAux", True)
         With RelZona_Aux
             .Where(New TField("SAux", "Emp_Id"), OperadoresFiltros.Igual, New TField("ZAux", "Emp_Id"))
             .Where(New TField("SAux", "Zona_Id"), OperadoresFiltros.Igual, New TField("ZAux", "Zona_Id"))
         End With
 
 
-        Dim RelNivel3_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Nivel3", "N3Aux", True)
+        Dim RelNivel3_Aux As TJoin = New TJoin(TTipoJoin.Left, "Nivel3", "N3Aux", True)
         With RelNivel3_Aux
             .Where(New TField("SAux", "Emp_Id"), OperadoresFiltros.Igual, New TField("N3Aux", "Emp_Id"))
             .Where(New TField("SAux", "Nivel1_id"), OperadoresFiltros.Igual, New TField("N3Aux", "Nivel1_id"))
@@ -69,7 +69,7 @@ Public Class TRepFact_PromocionCupones
             .Where(New TField("SAux", "Nivel3_id"), OperadoresFiltros.Igual, New TField("N3Aux", "Nivel3_id"))
         End With
 
-        Dim RelSeg_Usuario_Aux As TJoin = New TJoin(TTipoJoin.LeftJoin, "Seg_Usuario", "SUAux", True)
+        Dim RelSeg_Usuario_Aux As TJoin = New TJoin(TTipoJoin.Left, "Seg_Usuario", "SUAux", True)
         With RelSeg_Usuario_Aux
             .Where(New TField("FDPPC", "Usuario_Id_Actualizacion"), OperadoresFiltros.Igual, New TField("SUAux", "Usuario_Id"))
         End With
@@ -106,14 +106,14 @@ Public Class TRepFact_PromocionCupones
             .From(RelNivel3_Aux)
             .From(RelSeg_Usuario_Aux)
             .Where(New TField("FDPPC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.[In], New TConjunto(_Param.Sucursales))
-            .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Fecha_Creacion"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("FDPPC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Fecha_Creacion"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin with a strict less-than, so the whole end
             ' day is included even when creation dates carry a time. For example, Fecha_Fin on the
             ' 10th gives creation date < the 11th at 00:00, which keeps a coupon created on the
             ' 10th at 23:59.
             .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Fecha_Creacion"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
-            .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.[In], New TConjunto(_Param.Promociones))
+            .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Id"), OperadoresFiltros.En, New TConjunto(_Param.Promociones))
             ' "TO" means no status filter, and any other value must match the status exactly.
             If (Not _Param.Estado = "TO") Then
                 .Where(New TField("FDPPC", "Promocion_Patrocinador_Cupon_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))

@@ -24,16 +24,16 @@ Public Class TRepFact_RetiroDiversificado
             .From(New AccesoDatos.TFrom("Tipo_Gasto", "B", True))
             .From(New AccesoDatos.TFrom("Sucursal", "C", True))
 
-            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("B", "Emp_Id"))
-            .Where(New AccesoDatos.TField("A", "TipoGasto_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("B", "TipoGasto_Id"))
-            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Emp_id"))
-            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TField("C", "Suc_id"))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "Emp_Id"))
+            .Where(New AccesoDatos.TField("A", "TipoGasto_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "TipoGasto_Id"))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Emp_id"))
+            .Where(New AccesoDatos.TField("A", "Suc_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("C", "Suc_id"))
 
-            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros._Igual, New AccesoDatos.TValue(_Param.Empresa))
-            .Where(New AccesoDatos.TField("C", "Suc_Id"), AccesoDatos.OperadoresFiltros._In, New AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New AccesoDatos.TField("A", "Emp_Id"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(_Param.Empresa))
+            .Where(New AccesoDatos.TField("C", "Suc_Id"), AccesoDatos.OperadoresFiltros.En, New AccesoDatos.TConjunto(_Param.Sucursales))
 
-            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros._Mayor_Igual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
-            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros._Menor_Igual, New AccesoDatos.TValue(_Param.Fecha_Fin))
+            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros.MayorOIgual, New AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New AccesoDatos.TField("A", "Retiro_Fecha"), AccesoDatos.OperadoresFiltros.MenorOIgual, New AccesoDatos.TValue(_Param.Fecha_Fin))
 
         End With
 

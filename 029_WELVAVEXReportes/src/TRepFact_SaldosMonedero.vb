@@ -23,13 +23,13 @@ Public Class TRepFact_SaldosMonedero
         Dim TMonFin, TMonIni As New TQuery(_Transaccion.Conexion)
         Dim _Join3, _Join4 As TJoin
 
-        _Join3 = New TJoin(TTipoJoin.Left_Join, "Monedero_Tarjetas", "C", True)
+        _Join3 = New TJoin(TTipoJoin.Left, "Monedero_Tarjetas", "C", True)
         With _Join3
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "MonederoTarj_Id"), OperadoresFiltros.Igual, New TField("C", "monederotarj_id"))
         End With
 
-        _Join4 = New TJoin(TTipoJoin.Left_Join, "Monedero_Plan", "B", True)
+        _Join4 = New TJoin(TTipoJoin.Left, "Monedero_Plan", "B", True)
         With _Join4
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("C", "Monedero_Id"), OperadoresFiltros.Igual, New TField("B", "Monedero_Id"))
@@ -38,10 +38,10 @@ Public Class TRepFact_SaldosMonedero
         With TMonFin
             .Selected(New TMax(New TField("consecutivo"), "consecutivo"))
             .From(New TFrom("Monedero_Tarjetas_Mov_Histo", True))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, so movements timed at any hour of the
             ' end date are included. Every range filter in this method uses these same bounds.
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With
@@ -51,8 +51,8 @@ Public Class TRepFact_SaldosMonedero
             ' the highest to mark its last.
             .Selected(New TMin(New TField("consecutivo"), "consecutivo"))
             .From(New TFrom("Monedero_Tarjetas_Mov_Histo", True))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With
@@ -86,8 +86,8 @@ Public Class TRepFact_SaldosMonedero
             .Selected(New TValue(0, "mov_final"))
             .From(New TFrom("Monedero_Tarjetas_Mov_Histo", True))
             .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Mayor_y_Igual_Que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor_Que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("", "mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             .GroupBy("", "emp_id")
             .GroupBy("", "monederotarj_id")
         End With

@@ -49,15 +49,15 @@ Public Class TRepFact_Servicio_Externo_Proveedor_Servicio
 
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             ' Invoices with TipoDoc_id 0 are left out of every total.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
             ' The invoice date is compared as yyyyMMdd text, so Fecha_Inicio and Fecha_Fin
             ' must use that eight-digit form. Both ends are inclusive and the time of day is
             ' dropped, so the end date counts in full.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("C", "Caja_Nombre", TipoOrden.Ascendente)

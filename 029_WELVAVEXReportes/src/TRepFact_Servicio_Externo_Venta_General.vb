@@ -50,15 +50,15 @@ Public Class TRepFact_Servicio_Externo_Venta_General
 
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             ' Invoices with TipoDoc_id 0 never enter the sums.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
             ' The date is compared as yyyyMMdd text, so both parameters must be eight digits
             ' in that order. Both bounds are inclusive and time of day is ignored, so the
             ' whole final day counts.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("C", "Caja_Nombre", TipoOrden.Ascendente)

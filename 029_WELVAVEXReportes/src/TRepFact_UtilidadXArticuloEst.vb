@@ -51,26 +51,26 @@ Public Class TRepFact_UtilidadXArticuloEst
             ' Only the branch's company is filtered against the parameter. The Emp_Id equalities
             ' below carry it to items and statistics.
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both bounds are inclusive and compared as yyyyMMdd text, which sorts in date order
             ' only if Fecha_Inicio and Fecha_Fin use the same eight-digit form.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' An empty item list adds no item filter, so every item of the company is reported.
             If _Param.Articulos <> "" Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.IN_, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             ' Each daily row has a cost of at least 1, so a summed Costo_Total is at least 1 and
             ' the Margen_Costo division below never divides by zero.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorIgual, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("E", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Rows come sorted by branch name, then item name.
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.ASC)
-            .OrdenBy("A", "Articulo_Nombre", TipoOrden.ASC)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
         End With
 
     End Sub

@@ -57,16 +57,16 @@ Public Class TRepFact_UtilidadXCategoriaEst
             .From(New TFrom("Estadistica_Vta_Dia_Articulo", "E", True))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both bounds are inclusive and compared as yyyyMMdd text, so Fecha_Inicio and
             ' Fecha_Fin must use that eight-digit form to sort in date order.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' The category list is always applied, with no check for an empty list.
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.IN_, New TConjunto(_Param.Categorias))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             ' Each daily row has a cost of at least 1, so a summed Costo_Total is at least 1 and
             ' Margen_Costo never divides by zero.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorIgual, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             ' A category matches only within the item's company, because its id is compared
             ' together with Emp_Id.
@@ -76,11 +76,11 @@ Public Class TRepFact_UtilidadXCategoriaEst
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("E", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.ASC)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             ' Sorting by branch, then category, then item name keeps each category's items
             ' together within a branch.
-            .OrdenBy("C", "Categoria_Nombre", TipoOrden.ASC)
-            .OrdenBy("A", "Articulo_Nombre", TipoOrden.ASC)
+            .OrdenBy("C", "Categoria_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
         End With
 
     End Sub

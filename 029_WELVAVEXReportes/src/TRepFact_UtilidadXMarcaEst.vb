@@ -45,15 +45,15 @@ Public Class TRepFact_UtilidadXMarcaEst
             .From(New TFrom("Estadistica_Vta_Dia_Articulo", "E", True))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros._in, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both date bounds are inclusive. Fecha_Id is compared after formatting with LD_Short,
             ' so Fecha_Inicio and Fecha_Fin must be passed in that same format.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.LD_Short), OperadoresFiltros.mayor_o_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.LD_Short), OperadoresFiltros.menor_o_igual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("A", "Marca_Id"), OperadoresFiltros._in, New TConjunto(_Param.Marcas))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
             ' Rows with a cost below 1 are left out, so each summed Costo_Total is at least 1 and
             ' the cost margin never divides by zero.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.mayor_o_igual, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
 
             ' Every table is tied to the branch's company, and the brand is matched on company and
             ' id together.

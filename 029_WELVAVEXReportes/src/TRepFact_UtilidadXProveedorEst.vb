@@ -52,13 +52,13 @@ Public Class TRepFact_UtilidadXProveedorEst
 
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.DD_MM_AAAA), OperadoresFiltros.Mayor_Igual_que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.DD_MM_AAAA), OperadoresFiltros.Menor_Igual_que, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("AP", "Prov_Id"), OperadoresFiltros.In, New TConjunto(_Param.Proveedores))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("AP", "Prov_Id"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
             ' Every row that enters the sums has a cost of at least 1. This keeps Costo_Total
             ' above zero for the division in Margen_Costo.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.Mayor_Igual_que, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
 
 
             ' The tables are joined through these conditions, and every pair also matches on

@@ -16,13 +16,13 @@ Public Class TRepFact_UtilidadXRuta : Inherits TReporteBase
             .ResultData = True
             .SpName = "Rep_Fact_Utilidad_x_Ruta"
 
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.Direccion)
-            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Direccion)
-            .Param(New TValue(_Param.Ruta), TTipoParamSP.Direccion)
-            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Direccion)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Ruta), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
             ' The end date goes one day past Fecha_Fin, e.g. a Fecha_Fin on the 15th sends the
             ' 16th, so times during the 15th still fall before the bound.
-            .Param(New TValue(_Param.Fecha_Fin.AddDays(1)), TTipoParamSP.Direccion)
+            .Param(New TValue(_Param.Fecha_Fin.AddDays(1)), TTipoParamSP.Input)
 
         End With
     End Sub

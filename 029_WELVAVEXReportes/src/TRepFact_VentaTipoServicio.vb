@@ -53,28 +53,28 @@ Public Class TRepFact_VentaTipoServicio : Inherits TReporteBase
 
             ' Every join also compares Emp_id, so the header, the service and the branch must all
             ' belong to the company of the detail line.
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("B", "Emp_id"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._igual_, New TField("B", "TipoDoc_id"))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros._igual_, New TField("B", "Suc_id"))
-            .Where(New TField("A", "Caja_id"), OperadoresFiltros._igual_, New TField("B", "Caja_id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._igual_, New TField("B", "Factura_Id"))
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("C", "Emp_id"))
-            .Where(New TField("A", "Servicio_id"), OperadoresFiltros._igual_, New TField("C", "Servicio_id"))
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("D", "Emp_id"))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros._igual_, New TField("D", "Suc_id"))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
+            .Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TField("B", "Caja_id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            .Where(New TField("A", "Servicio_id"), OperadoresFiltros.Igual, New TField("C", "Servicio_id"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The date is compared as yyyyMMdd text, so Fecha_Inicio and Fecha_Fin must arrive in
             ' that same format for the text order to follow date order. Both bounds are inclusive.
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MayorIgual_, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MenorIgual_, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Only the chosen services are kept, on top of the company, branch and date filters.
-            .Where(New TField("A", "Servicio_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Servicios))
+            .Where(New TField("A", "Servicio_Id"), OperadoresFiltros.En, New TConjunto(_Param.Servicios))
 
             ' Documents whose header shows a zero service amount are left out, even if they have
             ' service lines.
-            .Where(New TField("B", "Factura_Servicios"), OperadoresFiltros._diferente_, New TValue(0))
+            .Where(New TField("B", "Factura_Servicios"), OperadoresFiltros.Diferente, New TValue(0))
 
         End With
         With Qry2
@@ -102,23 +102,23 @@ Public Class TRepFact_VentaTipoServicio : Inherits TReporteBase
             .From(New TFrom("PV_Servicio", "C", True))
             .From(New TFrom("Sucursal", "D", True))
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("B", "Emp_id"))
-            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._igual_, New TField("B", "TipoDoc_id"))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros._igual_, New TField("B", "Suc_id"))
-            .Where(New TField("A", "Caja_id"), OperadoresFiltros._igual_, New TField("B", "Caja_id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._igual_, New TField("B", "Factura_Id"))
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("C", "Emp_id"))
-            .Where(New TField("A", "Servicio_id"), OperadoresFiltros._igual_, New TField("C", "Servicio_id"))
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._igual_, New TField("D", "Emp_id"))
-            .Where(New TField("A", "Suc_id"), OperadoresFiltros._igual_, New TField("D", "Suc_id"))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MayorIgual_, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MenorIgual_, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            .Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_id"))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
+            .Where(New TField("A", "Caja_id"), OperadoresFiltros.Igual, New TField("B", "Caja_id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
+            .Where(New TField("A", "Servicio_id"), OperadoresFiltros.Igual, New TField("C", "Servicio_id"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("D", "Emp_id"))
+            .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("A", "Servicio_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Servicios))
+            .Where(New TField("A", "Servicio_Id"), OperadoresFiltros.En, New TConjunto(_Param.Servicios))
 
-            .Where(New TField("B", "Factura_Servicios"), OperadoresFiltros._diferente_, New TValue(0))
+            .Where(New TField("B", "Factura_Servicios"), OperadoresFiltros.Diferente, New TValue(0))
 
         End With
 

@@ -58,15 +58,15 @@ Public Class TRepFact_Venta_Servicio : Inherits TReporteBase
             .From(New TFrom("Factura_Encabezado", "A", True))
             .From(New TFrom("Sucursal", "B", True))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("B", "Emp_id"))
-            .Where(New TField("A", "suc_Id"), OperadoresFiltros._igual_, New TField("B", "Suc_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            .Where(New TField("A", "suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MayorIgual_, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MenorIgual_, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("A", "Factura_Servicios"), OperadoresFiltros._diferente_, New TValue(0))
+            .Where(New TField("A", "Factura_Servicios"), OperadoresFiltros.Diferente, New TValue(0))
 
         End With
         With Qry2
@@ -91,15 +91,15 @@ Public Class TRepFact_Venta_Servicio : Inherits TReporteBase
             .From(New TFrom("Ticket_Encabezado", "A", True))
             .From(New TFrom("Sucursal", "B", True))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TField("B", "Emp_id"))
-            .Where(New TField("A", "suc_Id"), OperadoresFiltros._igual_, New TField("B", "Suc_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            .Where(New TField("A", "suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._igual_, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._IN_, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MayorIgual_, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros._MenorIgual_, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("A", "Factura_Servicios"), OperadoresFiltros._diferente_, New TValue(0))
+            .Where(New TField("A", "Factura_Servicios"), OperadoresFiltros.Diferente, New TValue(0))
 
         End With
 

@@ -32,8 +32,8 @@ Public Class TRepFact_Venta_Top_Empresa
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Sorts by column position. Position 3 is the summed quantity, so reordering the
             ' selected fields changes the sort.

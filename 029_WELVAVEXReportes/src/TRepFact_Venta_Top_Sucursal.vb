@@ -42,9 +42,9 @@ Public Class TRepFact_Venta_Top_Sucursal
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             ' Only branches in the chosen set are counted.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Position 5 is the summed quantity. Adding or moving a selected field before it
             ' shifts this position.

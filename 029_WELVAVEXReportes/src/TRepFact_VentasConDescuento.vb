@@ -24,7 +24,7 @@ Public Class TRepFact_VentasConDescuento
             .Selected(New TField("D", "Descuento_Nombre", "Descuento_Nombre"))
             ' The discount amount is multiplied by the line quantity. Example: 2.50 × 4 units =
             ' 10.00 in Monto_Total.
-            .Selected(New TSum(New TExpOperation(New TField("D", "Descuento_Monto"), OperacionExp.Multiplicacion, New TField("Detalle_Cantidad")), "Monto_Total"))
+            .Selected(New TSum(New TExpOperation(New TField("D", "Descuento_Monto"), OperacionExp.Mult, New TField("Detalle_Cantidad")), "Monto_Total"))
 
             'Agregando los servicios y los gastos puestos directamente a la cuenta
             .Selected(New TSum(New TField("F", "Factura_Gasto", ""), "Factura_Gasto"))
@@ -39,15 +39,15 @@ Public Class TRepFact_VentasConDescuento
             .From(New TFrom("Factura_Detalle_Descuento", "D", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             ' Only invoices with a document type above 0 are counted.
             .Where(New TField("F", "TipoDoc_id"), OperadoresFiltros.Mayor, New TValue(0))
 
             .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             ' Invoices are filtered on Factura_Fecha as yyyyMMdd text, with both ends inclusive.
-            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
 
             ' Detail lines are matched to their header on the full key, including Caja_Id, so
@@ -67,7 +67,7 @@ Public Class TRepFact_VentasConDescuento
             ' was applied to.
             .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("FD", "Articulo_Id"))
             ' Only the discounts listed in the parameters are reported.
-            .Where(New TField("D", "Descuento_Id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Descuentos))
+            .Where(New TField("D", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Param.Descuentos))
 
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
         End With

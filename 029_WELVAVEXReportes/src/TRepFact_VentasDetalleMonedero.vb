@@ -19,141 +19,141 @@ Public Class TRepFact_VentasDetalleMonedero
     Protected Overrides Sub Generar_Query()
         Dim _Query1 As New TQuery(_Transaccion.Conexion)
         Dim _Query2 As New TQuery(_Transaccion.Conexion)
-        Dim _join1 As New TJoin(TTipoJoin.JOIN_LEFT, "factura_detalle", "B", True)
+        Dim _join1 As New TJoin(TTipoJoin.Left, "factura_detalle", "B", True)
 
         With _join1
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("B", "TipoDoc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TField("B", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
         End With
 
         ' Ticket lines match the header on Factura_Id too. The alias B repeats the one in
         ' _join1 without a clash, because each join is used only inside its own subquery.
-        Dim _Join2 As New TJoin(TTipoJoin.JOIN_LEFT, "Ticket_Detalle", "B", True)
+        Dim _Join2 As New TJoin(TTipoJoin.Left, "Ticket_Detalle", "B", True)
 
 
         With _Join2
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros._Igual, New TField("B", "TipoDoc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros._Igual, New TField("B", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros._Igual, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
         End With
 
-        Dim _Join3 As New TJoin(TTipoJoin.JOIN_LEFT, "Sucursal", "C", True)
+        Dim _Join3 As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
         With _Join3
             ' These joins read tmp, the derived union, so they depend on the column aliases
             ' chosen in both subqueries.
-            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            .Where(New TField("tmp", "Suc_Id"), OperadoresFiltros._Igual, New TField("C", "Suc_Id"))
+            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("tmp", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         End With
 
-        Dim _Join4 As New TJoin(TTipoJoin.JOIN_LEFT, "Zona", "D", True)
+        Dim _Join4 As New TJoin(TTipoJoin.Left, "Zona", "D", True)
         With _Join4
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("D", "Emp_Id"))
-            .Where(New TField("C", "Zona_Id"), OperadoresFiltros._Igual, New TField("D", "Zona_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
         End With
 
-        Dim _Join6 As New TJoin(TTipoJoin.JOIN_LEFT, "Articulo", "F", True)
+        Dim _Join6 As New TJoin(TTipoJoin.Left, "Articulo", "F", True)
         With _Join6
-            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros._Igual, New TField("F", "Emp_Id"))
-            .Where(New TField("tmp", "articulo_id"), OperadoresFiltros._Igual, New TField("F", "articulo_id"))
+            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            .Where(New TField("tmp", "articulo_id"), OperadoresFiltros.Igual, New TField("F", "articulo_id"))
         End With
 
-        Dim _Join6A As New TJoin(TTipoJoin.JOIN_LEFT, "Casa", "G", True)
+        Dim _Join6A As New TJoin(TTipoJoin.Left, "Casa", "G", True)
         With _Join6A
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros._Igual, New TField("G", "Emp_Id"))
-            .Where(New TField("F", "Casa_Id"), OperadoresFiltros._Igual, New TField("G", "Casa_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("G", "Casa_Id"))
         End With
 
         ' Only this join is INNER. A sale whose customer has no row in Cliente for the same
         ' company is left out of the report.
-        Dim _Join7 As New TJoin(TTipoJoin.JOIN_INNER, "Cliente", "H", True)
+        Dim _Join7 As New TJoin(TTipoJoin.Inner, "Cliente", "H", True)
         With _Join7
-            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros._Igual, New TField("H", "Emp_Id"))
-            .Where(New TField("tmp", "Cliente_Id"), OperadoresFiltros._Igual, New TField("H", "Cliente_Id"))
+            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            .Where(New TField("tmp", "Cliente_Id"), OperadoresFiltros.Igual, New TField("H", "Cliente_Id"))
         End With
 
-        Dim _Join8 As New TJoin(TTipoJoin.JOIN_LEFT, "Tipo_Cliente", "I", True)
+        Dim _Join8 As New TJoin(TTipoJoin.Left, "Tipo_Cliente", "I", True)
         With _Join8
-            .Where(New TField("H", "Emp_Id"), OperadoresFiltros._Igual, New TField("I", "Emp_Id"))
-            .Where(New TField("H", "Tipo_Id"), OperadoresFiltros._Igual, New TField("I", "Tipo_Id"))
+            .Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+            .Where(New TField("H", "Tipo_Id"), OperadoresFiltros.Igual, New TField("I", "Tipo_Id"))
         End With
 
-        Dim _Join9 As New TJoin(TTipoJoin.JOIN_LEFT, "Monedero_Tarjetas", "J", True)
+        Dim _Join9 As New TJoin(TTipoJoin.Left, "Monedero_Tarjetas", "J", True)
         With _Join9
-            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros._Igual, New TField("J", "Emp_Id"))
+            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
             ' The card number from the header is matched to MonederoTarj_Id. When no card row
             ' is found, every J column is NULL, and so are the joins that hang from J (E and
             ' K).
-            .Where(New TField("tmp", "NumTarjeta"), OperadoresFiltros._Igual, New TField("J", "MonederoTarj_Id"))
+            .Where(New TField("tmp", "NumTarjeta"), OperadoresFiltros.Igual, New TField("J", "MonederoTarj_Id"))
         End With
 
-        Dim _Join10 As New TJoin(TTipoJoin.JOIN_LEFT, "Nivel3", "E", True)
+        Dim _Join10 As New TJoin(TTipoJoin.Left, "Nivel3", "E", True)
         With _Join10
-            .Where(New TField("J", "Emp_Id"), OperadoresFiltros._Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             ' The level-3 row is found by all three level ids stored on the card, not by
             ' Nivel3_Id alone.
-            .Where(New TField("J", "Monedero_Nivel3"), OperadoresFiltros._Igual, New TField("E", "Nivel3_Id"))
-            .Where(New TField("J", "Monedero_Nivel2"), OperadoresFiltros._Igual, New TField("E", "Nivel2_Id"))
-            .Where(New TField("J", "Monedero_Nivel1"), OperadoresFiltros._Igual, New TField("E", "Nivel1_Id"))
+            .Where(New TField("J", "Monedero_Nivel3"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
+            .Where(New TField("J", "Monedero_Nivel2"), OperadoresFiltros.Igual, New TField("E", "Nivel2_Id"))
+            .Where(New TField("J", "Monedero_Nivel1"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
         End With
 
-        Dim _Join12 As New TJoin(TTipoJoin.JOIN_LEFT, "Monedero_Plan", "K", True)
+        Dim _Join12 As New TJoin(TTipoJoin.Left, "Monedero_Plan", "K", True)
         With _Join12
-            .Where(New TField("J", "Emp_Id"), OperadoresFiltros._Igual, New TField("K", "Emp_Id"))
-            .Where(New TField("J", "Monedero_Id"), OperadoresFiltros._Igual, New TField("K", "Monedero_Id"))
+            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id"))
+            .Where(New TField("J", "Monedero_Id"), OperadoresFiltros.Igual, New TField("K", "Monedero_Id"))
         End With
 
-        Dim _Join13 As New TJoin(TTipoJoin.JOIN_LEFT, "Vendedor", "L", True)
+        Dim _Join13 As New TJoin(TTipoJoin.Left, "Vendedor", "L", True)
         With _Join13
-            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros._Igual, New TField("L", "Emp_Id"))
-            .Where(New TField("tmp", "Vendedor_Id"), OperadoresFiltros._Igual, New TField("L", "Vendedor_Id"))
+            .Where(New TField("tmp", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
+            .Where(New TField("tmp", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("L", "Vendedor_Id"))
         End With
 
 
         ' The category chain climbs from level 4 up to the top category. Each level joins on
         ' the key prefix of the level below it.
-        Dim _join18 As New TJoin(TTipoJoin.JOIN_LEFT, "SubCategoria4_Articulo", "M", True)
+        Dim _join18 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "M", True)
         With _join18
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros._Igual, New TField("M", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros._Igual, New TField("M", "Categoria_Id"))
-            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("M", "SubCategoria_Id"))
-            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("M", "SubCategoria2_Id"))
-            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros._Igual, New TField("M", "SubCategoria3_Id"))
-            .Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros._Igual, New TField("M", "SubCategoria4_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("M", "Categoria_Id"))
+            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria_Id"))
+            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria2_Id"))
+            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria3_Id"))
+            .Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria4_Id"))
         End With
 
-        Dim _join19 As New TJoin(TTipoJoin.JOIN_LEFT, "SubCategoria3_Articulo", "N", True)
+        Dim _join19 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "N", True)
         With _join19
-            .Where(New TField("M", "Emp_Id"), OperadoresFiltros._Igual, New TField("N", "Emp_Id"))
-            .Where(New TField("M", "Categoria_Id"), OperadoresFiltros._Igual, New TField("N", "Categoria_Id"))
-            .Where(New TField("M", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("N", "SubCategoria_Id"))
-            .Where(New TField("M", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("N", "SubCategoria2_Id"))
-            .Where(New TField("M", "SubCategoria3_Id"), OperadoresFiltros._Igual, New TField("N", "SubCategoria3_Id"))
+            .Where(New TField("M", "Emp_Id"), OperadoresFiltros.Igual, New TField("N", "Emp_Id"))
+            .Where(New TField("M", "Categoria_Id"), OperadoresFiltros.Igual, New TField("N", "Categoria_Id"))
+            .Where(New TField("M", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria_Id"))
+            .Where(New TField("M", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria2_Id"))
+            .Where(New TField("M", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria3_Id"))
         End With
 
-        Dim _join20 As New TJoin(TTipoJoin.JOIN_LEFT, "SubCategoria2_Articulo", "O", True)
+        Dim _join20 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "O", True)
         With _join20
-            .Where(New TField("N", "Emp_Id"), OperadoresFiltros._Igual, New TField("O", "Emp_Id"))
-            .Where(New TField("N", "Categoria_Id"), OperadoresFiltros._Igual, New TField("O", "Categoria_Id"))
-            .Where(New TField("N", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("O", "SubCategoria_Id"))
-            .Where(New TField("N", "SubCategoria2_Id"), OperadoresFiltros._Igual, New TField("O", "SubCategoria2_Id"))
+            .Where(New TField("N", "Emp_Id"), OperadoresFiltros.Igual, New TField("O", "Emp_Id"))
+            .Where(New TField("N", "Categoria_Id"), OperadoresFiltros.Igual, New TField("O", "Categoria_Id"))
+            .Where(New TField("N", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria_Id"))
+            .Where(New TField("N", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria2_Id"))
         End With
 
-        Dim _join21 As New TJoin(TTipoJoin.JOIN_LEFT, "SubCategoria_Articulo", "P", True)
+        Dim _join21 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "P", True)
         With _join21
-            .Where(New TField("O", "Emp_Id"), OperadoresFiltros._Igual, New TField("P", "Emp_Id"))
-            .Where(New TField("O", "Categoria_Id"), OperadoresFiltros._Igual, New TField("P", "Categoria_Id"))
-            .Where(New TField("O", "SubCategoria_Id"), OperadoresFiltros._Igual, New TField("P", "SubCategoria_Id"))
+            .Where(New TField("O", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
+            .Where(New TField("O", "Categoria_Id"), OperadoresFiltros.Igual, New TField("P", "Categoria_Id"))
+            .Where(New TField("O", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria_Id"))
         End With
 
-        Dim _join22 As New TJoin(TTipoJoin.JOIN_LEFT, "Categoria_Articulo", "Q", True)
+        Dim _join22 As New TJoin(TTipoJoin.Left, "Categoria_Articulo", "Q", True)
         With _join22
-            .Where(New TField("P", "Emp_Id"), OperadoresFiltros._Igual, New TField("Q", "Emp_Id"))
-            .Where(New TField("P", "Categoria_Id"), OperadoresFiltros._Igual, New TField("Q", "Categoria_Id"))
+            .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("Q", "Emp_Id"))
+            .Where(New TField("P", "Categoria_Id"), OperadoresFiltros.Igual, New TField("Q", "Categoria_Id"))
         End With
 
         Dim CaseCodPrincipal As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Id"), "Articulo_Codigo_Principal")
@@ -166,12 +166,12 @@ Public Class TRepFact_VentasDetalleMonedero
         CaseCanal.AddWhen(New TValue("EX"), New TValue("Domicilio"))
         CaseCanal.AddWhen(New TValue("PU"), New TValue("Tienda"))
 
-        Dim OperacionMontoDesc As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp._Multiplicacion, New TField("tmp", "Detalle_Descuento_Monto"))
-        Dim OperacionCantDescuento As New TExpOperation(New TField("tmp", "ROUND( Detalle_Cantidad,2)"), OperacionExp._Multiplicacion, New TField("tmp", "ROUND(Detalle_Precio_Unitario,2)"))
-        Dim OperacionPrecioMenosDesc As New TExpOperation(New TField("tmp", "ROUND(Detalle_Precio_Unitario,2)"), OperacionExp._Resta, New TField("tmp", "ROUND(Detalle_Descuento_Monto,2)"))
-        Dim OperacionDetTotal As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp._Multiplicacion, OperacionPrecioMenosDesc)
-        Dim OperacionMontoAcumulado As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp._Multiplicacion, New TField("tmp", "Detalle_AcumMonedero"))
-        Dim OperacionCostoVenta As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp._Multiplicacion, New TField("tmp", "Detalle_Costo_Unitario"))
+        Dim OperacionMontoDesc As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp.Mult, New TField("tmp", "Detalle_Descuento_Monto"))
+        Dim OperacionCantDescuento As New TExpOperation(New TField("tmp", "ROUND( Detalle_Cantidad,2)"), OperacionExp.Mult, New TField("tmp", "ROUND(Detalle_Precio_Unitario,2)"))
+        Dim OperacionPrecioMenosDesc As New TExpOperation(New TField("tmp", "ROUND(Detalle_Precio_Unitario,2)"), OperacionExp.Resta, New TField("tmp", "ROUND(Detalle_Descuento_Monto,2)"))
+        Dim OperacionDetTotal As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp.Mult, OperacionPrecioMenosDesc)
+        Dim OperacionMontoAcumulado As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp.Mult, New TField("tmp", "Detalle_AcumMonedero"))
+        Dim OperacionCostoVenta As New TExpOperation(New TField("tmp", "Detalle_Cantidad"), OperacionExp.Mult, New TField("tmp", "Detalle_Costo_Unitario"))
 
         ' The two selects feed one union, so they must list the same columns in the same
         ' order. The outer query reads them through these aliases, such as tmp.NumTarjeta and
@@ -193,16 +193,16 @@ Public Class TRepFact_VentasDetalleMonedero
             .Selected(New TField("A", "Factura_Origen", "Factura_Origen"))
             .From(New TFrom("factura_encabezado", "A", True))
             .From(_join1)
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' Only purchases with a wallet card count. An empty card number and the value "0"
             ' both mean no card.
-            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue(""))
-            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue("0"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros.Diferente, New TValue(""))
+            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros.Diferente, New TValue("0"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Style 112 turns the date into yyyymmdd text, so the time of day plays no part in
             ' the range test. The upper bound is Fecha_Fin itself.
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         With _Query2
@@ -222,12 +222,12 @@ Public Class TRepFact_VentasDetalleMonedero
             .Selected(New TField("A", "Factura_Origen", "Factura_Origen"))
             .From(New TFrom("Ticket_Encabezado", "A", True))
             .From(_Join2)
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue(""))
-            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros._Distinto, New TValue("0"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros.Diferente, New TValue(""))
+            .Where(New TField("A", "MonederoTarj_id"), OperadoresFiltros.Diferente, New TValue("0"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         ' Invoices and tickets are combined into one row source. The final order comes only
@@ -296,7 +296,7 @@ Public Class TRepFact_VentasDetalleMonedero
             ' Filtering on M in the WHERE clause drops every row without a matching
             ' SubCategoria4_Articulo row, so the LEFT joins from tmp to F and from F to M act
             ' as inner joins.
-            .Where(New TField("M", "Consecutivo"), OperadoresFiltros._In, New TConjunto(_Param.CategoriaNiveles))
+            .Where(New TField("M", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Param.CategoriaNiveles))
             ' Rows are sorted by document date, oldest first. Rows with the same date have no
             ' set order between invoices and tickets.
             .OrdenBy("tmp", "Factura_Fecha", TipoOrden.Ascendente)

@@ -48,20 +48,20 @@ Public Class TRepFact_VentasXArticulo
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Articulo_Info", "A", True))
             .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Pertenece, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The tables are listed without explicit joins, so each pairing condition here and
             ' below is required; dropping one multiplies rows and inflates every sum.
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
             ' Dates are compared as ISO 8601 strings, so Fecha_Inicio and Fecha_Fin must use
             ' the same format for the text order to match the calendar. Both bounds are
             ' inclusive.
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.FechaISO8601), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.FechaISO8601), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             ' Without this filter every article of the chosen branches is included.
             If _Param.TodosArticulos = False Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Pertenece, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_ID"))

@@ -62,56 +62,56 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         QFactura.From(New TFrom("Casa", "E", True))
         QFactura.From(New TFrom("Seg_Usuario", "F", True))
 
-        QFactura.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
+        QFactura.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
         ' Only document type 1 is read. C and D are joined on A's TipoDoc_id, so the whole join
         ' stays in that type.
-        QFactura.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(1))
-        QFactura.Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
-        QFactura.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Mayor, New TValue(0))
+        QFactura.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(1))
+        QFactura.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+        QFactura.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-        QFactura.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Mayor, New TValue(0))
-        QFactura.Where(New TField("A", "Detalle_Id"), OperadoresFiltros._Mayor, New TValue(0))
-        QFactura.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
+        QFactura.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        QFactura.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        QFactura.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 
-        QFactura.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        QFactura.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
         ' An empty brand list means no brand filter. Sucursales has no such check and is always
         ' applied.
         If _Param.Casas <> "" Then
-            QFactura.Where(New TField("B", "Casa_Id"), OperadoresFiltros._In, New TConjunto(_Param.Casas))
+            QFactura.Where(New TField("B", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
         End If
 
-        QFactura.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QFactura.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("A", "TipoDoc_id"))
-        QFactura.Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        QFactura.Where(New TField("C", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
-        QFactura.Where(New TField("C", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
+        QFactura.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QFactura.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
+        QFactura.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        QFactura.Where(New TField("C", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+        QFactura.Where(New TField("C", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
 
         ' An empty cashier list means all cashiers.
         If _Param.Cajeros <> "" Then
-            QFactura.Where(New TField("C", "Usuario_Id"), OperadoresFiltros._In, New TConjunto(_Param.Cajeros))
+            QFactura.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.En, New TConjunto(_Param.Cajeros))
         End If
 
         ' The date is compared as a YYYYMMDD string, so Fecha_Inicio and Fecha_Fin must use that
         ' format for text order to match date order. Both ends are inclusive.
-        QFactura.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros._Mayorigual, New TValue(_Param.Fecha_Inicio))
-        QFactura.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros._Menorigual, New TValue(_Param.Fecha_Fin))
+        QFactura.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        QFactura.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-        QFactura.Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QFactura.Where(New TField("D", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("A", "TipoDoc_id"))
-        QFactura.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        QFactura.Where(New TField("D", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
-        QFactura.Where(New TField("D", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
+        QFactura.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QFactura.Where(New TField("D", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
+        QFactura.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        QFactura.Where(New TField("D", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+        QFactura.Where(New TField("D", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
         ' A coupon's Detalle_Id numbers the coupons, not the detail lines, so each coupon line
         ' pairs with the first detail line of its article in the same document.
-        QFactura.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Igual, Nothing, PrimeraLinea("Factura_Detalle"))
-        QFactura.Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        QFactura.Where(New TField("D", "Detalle_Id"), OperadoresFiltros.Igual, Nothing, PrimeraLinea("Factura_Detalle"))
+        QFactura.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-        QFactura.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
+        QFactura.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         ' The brand name comes from the article's Casa_Id within the same company.
-        QFactura.Where(New TField("E", "Casa_Id"), OperadoresFiltros._Igual, New TField("B", "Casa_Id"))
+        QFactura.Where(New TField("E", "Casa_Id"), OperadoresFiltros.Igual, New TField("B", "Casa_Id"))
 
         ' The user is matched by Usuario_Id only, with no company condition.
-        QFactura.Where(New TField("F", "Usuario_Id"), OperadoresFiltros._Igual, New TField("C", "Usuario_Id"))
+        QFactura.Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TField("C", "Usuario_Id"))
 
 
         QTicket.Selected(New TField("A", "Articulo_Id"))
@@ -140,43 +140,43 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         QTicket.From(New TFrom("Casa", "E", True))
         QTicket.From(New TFrom("Seg_Usuario", "F", True))
 
-        QTicket.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-        QTicket.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros._Igual, New TValue(1))
-        QTicket.Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
-        QTicket.Where(New TField("A", "Caja_Id"), OperadoresFiltros._Mayor, New TValue(0))
+        QTicket.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+        QTicket.Where(New TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(1))
+        QTicket.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+        QTicket.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-        QTicket.Where(New TField("A", "Factura_Id"), OperadoresFiltros._Mayor, New TValue(0))
-        QTicket.Where(New TField("A", "Detalle_Id"), OperadoresFiltros._Mayor, New TValue(0))
+        QTicket.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Mayor, New TValue(0))
+        QTicket.Where(New TField("A", "Detalle_Id"), OperadoresFiltros.Mayor, New TValue(0))
 
-        QTicket.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QTicket.Where(New TField("B", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        QTicket.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QTicket.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
         If _Param.Casas <> "" Then
-            QTicket.Where(New TField("B", "Casa_Id"), OperadoresFiltros._In, New TConjunto(_Param.Casas))
+            QTicket.Where(New TField("B", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
         End If
 
-        QTicket.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QTicket.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("A", "TipoDoc_id"))
-        QTicket.Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        QTicket.Where(New TField("C", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
-        QTicket.Where(New TField("C", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
+        QTicket.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QTicket.Where(New TField("C", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
+        QTicket.Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        QTicket.Where(New TField("C", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+        QTicket.Where(New TField("C", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
         If _Param.Cajeros <> "" Then
-            QTicket.Where(New TField("C", "Usuario_Id"), OperadoresFiltros._In, New TConjunto(_Param.Cajeros))
+            QTicket.Where(New TField("C", "Usuario_Id"), OperadoresFiltros.En, New TConjunto(_Param.Cajeros))
         End If
-        QTicket.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros._Mayorigual, New TValue(_Param.Fecha_Inicio))
-        QTicket.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros._Menorigual, New TValue(_Param.Fecha_Fin))
+        QTicket.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        QTicket.Where(New TDateTOString(New TField("C", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-        QTicket.Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QTicket.Where(New TField("D", "TipoDoc_id"), OperadoresFiltros._Igual, New TField("A", "TipoDoc_id"))
-        QTicket.Where(New TField("D", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-        QTicket.Where(New TField("D", "Caja_Id"), OperadoresFiltros._Igual, New TField("A", "Caja_Id"))
-        QTicket.Where(New TField("D", "Factura_Id"), OperadoresFiltros._Igual, New TField("A", "Factura_Id"))
-        QTicket.Where(New TField("D", "Detalle_Id"), OperadoresFiltros._Igual, Nothing, PrimeraLinea("Ticket_Detalle"))
-        QTicket.Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+        QTicket.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QTicket.Where(New TField("D", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("A", "TipoDoc_id"))
+        QTicket.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+        QTicket.Where(New TField("D", "Caja_Id"), OperadoresFiltros.Igual, New TField("A", "Caja_Id"))
+        QTicket.Where(New TField("D", "Factura_Id"), OperadoresFiltros.Igual, New TField("A", "Factura_Id"))
+        QTicket.Where(New TField("D", "Detalle_Id"), OperadoresFiltros.Igual, Nothing, PrimeraLinea("Ticket_Detalle"))
+        QTicket.Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-        QTicket.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-        QTicket.Where(New TField("E", "Casa_Id"), OperadoresFiltros._Igual, New TField("B", "Casa_Id"))
+        QTicket.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+        QTicket.Where(New TField("E", "Casa_Id"), OperadoresFiltros.Igual, New TField("B", "Casa_Id"))
 
-        QTicket.Where(New TField("F", "Usuario_Id"), OperadoresFiltros._Igual, New TField("C", "Usuario_Id"))
+        QTicket.Where(New TField("F", "Usuario_Id"), OperadoresFiltros.Igual, New TField("C", "Usuario_Id"))
 
         ' Both selects list the same columns in the same order, sharing the three CASE objects, so
         ' the union lines up. Any column added to one query must be added to the other at the same
@@ -193,7 +193,7 @@ Public Class TRepFact_VentasXArticuloCuponAutomatico
         QLinea.Selected(New TMin(New TField("DL", "Detalle_Id"), "Detalle_Id"))
         QLinea.From(New TFrom(pTabla, "DL", True))
         For Each Campo As String In {"Emp_Id", "TipoDoc_id", "Suc_Id", "Caja_Id", "Factura_Id", "Articulo_Id"}
-            QLinea.Where(New TField("DL", Campo), OperadoresFiltros._Igual, New TField("A", Campo))
+            QLinea.Where(New TField("DL", Campo), OperadoresFiltros.Igual, New TField("A", Campo))
         Next
         Return QLinea
     End Function

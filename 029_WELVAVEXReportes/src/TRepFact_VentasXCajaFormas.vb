@@ -55,7 +55,7 @@ Public Class TRepFact_VentasXCajaFormas
             .From(New TFrom("Factura_Encabezado", "E", True))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Registers, invoices and branches are matched on company, branch and register
             ' together. An invoice from a register with the same Caja_Id at another branch is
             ' therefore not counted here.
@@ -64,14 +64,14 @@ Public Class TRepFact_VentasXCajaFormas
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             ' Documents with TipoDoc_id 0 are left out of every total, including taxes and
             ' discounts.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
             ' The dates are compared as text, so Fecha_Inicio and Fecha_Fin must use the same ANSI
             ' format for the order to hold. Both bounds are inclusive.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.ANSI), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.ANSI), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
 
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)

@@ -56,12 +56,12 @@ Public Class TRepFact_VentasXCajaSucursal
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E", True))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Contenido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Daily statistics are filtered on Fecha_Id as yyyyMMdd text, with both ends
             ' inclusive. The parameters must use the same format.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' The statistics are joined to the branch on both company and branch ids, because
             ' branch ids alone are not shown to be unique across companies.

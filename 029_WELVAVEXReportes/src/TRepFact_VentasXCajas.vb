@@ -44,7 +44,7 @@ Public Class TRepFact_VentasXCajas
             .From(New TFrom("Caja", "C", True))
             .From(New TFrom("Factura_Encabezado", "E", True))
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Pertenece, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Tables are listed without explicit joins, so these pairings of branch, register
             ' and header are required; losing one multiplies rows in every sum.
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
@@ -56,8 +56,8 @@ Public Class TRepFact_VentasXCajas
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
             ' Dates are compared as ISO 8601 text with inclusive bounds, so Fecha_Inicio and
             ' Fecha_Fin must be in that format.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.FechaISO8601), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.FechaISO8601), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Rows come out grouped by branch name, then register name.
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("C", "Caja_Nombre", TipoOrden.Ascendente)

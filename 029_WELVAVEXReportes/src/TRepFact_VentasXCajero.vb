@@ -83,7 +83,7 @@ Public Class TRepFact_VentasXCajero
             ' Tables are joined through WHERE equalities. Only rows of the requested company and
             ' of branches in _Param.Sucursales are kept.
             .Where(New TField("S", "Emp_id"), , New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("C", "Emp_id"), , New TField("S", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
@@ -94,8 +94,8 @@ Public Class TRepFact_VentasXCajero
             .Where(New TField("E", "Caja_Id"), , New TField("C", "Caja_Id"))
             ' Both bounds are whole days written as yyyyMMdd plus a time. A range from one day to
             ' the same day covers 00:00:00 through 23:59:59 of that day.
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Mayor_igual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd") & " 00:00:00"))
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor_igual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd") & " 23:59:59"))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd") & " 00:00:00"))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd") & " 23:59:59"))
             .Where(New TField("U", "Usuario_Id"), , New TField("E", "Usuario_Id"))
 
         End With
@@ -152,7 +152,7 @@ Public Class TRepFact_VentasXCajero
             .From(New TFrom("Seg_Usuario", "U", True))
 
             .Where(New TField("S", "Emp_id"), , New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("C", "Emp_id"), , New TField("S", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
@@ -160,8 +160,8 @@ Public Class TRepFact_VentasXCajero
             .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), , New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), , New TField("C", "Caja_Id"))
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Mayor_igual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd") & " 00:00:00"))
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor_igual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd") & " 23:59:59"))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd") & " 00:00:00"))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MenorOIgual, New TValue(Format(_Param.Fecha_Fin, "yyyyMMdd") & " 23:59:59"))
             .Where(New TField("U", "Usuario_Id"), , New TField("E", "Usuario_Id"))
             ' The sort keys are set only on the ticket query, the last one added to the union, and
             ' they name output aliases with no table prefix. SQL allows a single ORDER BY for a

@@ -50,17 +50,17 @@ Public Class TRepFact_VentasXCajeroCierre
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             ' Rows with TipoDoc_id 0 are left out of every total.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.DiferenteQue, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
             ' The date is compared as a year-month-day string, so the time of day is dropped and
             ' invoices at any hour of Fecha_Fin still match. Both bounds are inclusive.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AnioMesDia), OperadoresFiltros.MayorOIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AnioMesDia), OperadoresFiltros.MenorOIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Inclusive cashier range on Usuario_Id; Valor_Minimo above Valor_Maximo returns no
             ' rows.
-            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MayorOIgualQue, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MenorOIgualQue, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
             'ORDER BY
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)

@@ -11,16 +11,16 @@ Public Class TRepFact_VentasXCajeroDeta
         ' Discount, tax and expense are per-unit amounts, so each is multiplied by quantity.
         ' Example: price 10, discount 2, tax 1.04, expense 0.5, quantity 3 gives Bruto 30, Neto
         ' (10-2)*3 = 24, Total (8+1.04+0.5)*3 = 28.62, Descuento 6, Impuesto 3.12.
-        Dim Monto_Bruto As New TExpOperation(New TField("DE", "Detalle_Precio_Unitario"), OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_Bruto As New TExpOperation(New TField("DE", "Detalle_Precio_Unitario"), OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
         Dim Monto1 As New TExpOperation(New TField("DE", "Detalle_Precio_Unitario"), OperacionExp.Resta, New TField("DE", "Detalle_Descuento_Monto"))
-        Dim Monto_Neto As New TExpOperation(Monto1, OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_Neto As New TExpOperation(Monto1, OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
         Dim Monto2 As New TExpOperation(Monto1, OperacionExp.Suma, New TField("DE", "Detalle_Impuesto_Monto"))
         Dim Monto3 As New TExpOperation(Monto2, OperacionExp.Suma, New TField("DE", "Detalle_Gasto_Monto"))
-        Dim Monto_Total As New TExpOperation(Monto3, OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_Total As New TExpOperation(Monto3, OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
 
-        Dim Monto_DesCantidad As New TExpOperation(New TField("DE", "Detalle_Precio_Unitario"), OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
-        Dim Monto_DesDescuento As New TExpOperation(New TField("DE", "Detalle_Descuento_Monto"), OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
-        Dim Monto_DesImpuesto As New TExpOperation(New TField("DE", "Detalle_Impuesto_Monto"), OperacionExp.Producto, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_DesCantidad As New TExpOperation(New TField("DE", "Detalle_Precio_Unitario"), OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_DesDescuento As New TExpOperation(New TField("DE", "Detalle_Descuento_Monto"), OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
+        Dim Monto_DesImpuesto As New TExpOperation(New TField("DE", "Detalle_Impuesto_Monto"), OperacionExp.Mult, New TField("DE", "Detalle_Cantidad"))
 
         With _Query
             'SELECT
@@ -54,7 +54,7 @@ Public Class TRepFact_VentasXCajeroDeta
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("D", "Depto_Id"), OperadoresFiltros.Igual, New TField("A", "Depto_Id"))
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.DiferenteQue, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("DE", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             ' Detail lines match their header on all five keys; dropping one would repeat lines
@@ -70,12 +70,12 @@ Public Class TRepFact_VentasXCajeroDeta
             ' Only articles whose department is in Departamentos are counted; an empty set returns
             ' no rows.
             .Where(New TField("D", "Depto_Id"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
-            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MayorOIgualQue, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MenorOIgualQue, New TValue(_Param.Valor_Maximo))
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgualQue, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end is exclusive at the day after Fecha_Fin, so all of that last day is
             ' included. If Fecha_Fin has a time part, the cutoff moves by that time.
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MenorQue, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             'ORDER BY
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
             .OrdenBy("U", "Usuario_Nombre", TipoOrden.Ascendente)

@@ -76,7 +76,7 @@ Public Class TRepFact_VentasXCajeroDev
             .From(New TFrom("Seg_Usuario", "U", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
@@ -90,8 +90,8 @@ Public Class TRepFact_VentasXCajeroDev
             ' Both bounds are inclusive and compared as YYYYMMDD text, so Fecha_Inicio and
             ' Fecha_Fin must be in that format. Any time of day on the last day still passes,
             ' since only the date part is compared.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
             ' Only Tipo_Id 3 rows pass, so of the CASE above only the Factura_Tipo3 branch can
@@ -100,8 +100,8 @@ Public Class TRepFact_VentasXCajeroDev
 
             ' Inclusive cashier id range. If Valor_Minimo is greater than Valor_Maximo, no row
             ' passes.
-            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.Menor_Igual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
         End With
 
         '-----------------------------------------------------
@@ -148,7 +148,7 @@ Public Class TRepFact_VentasXCajeroDev
             .From(New TFrom("Seg_Usuario", "U", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
@@ -158,14 +158,14 @@ Public Class TRepFact_VentasXCajeroDev
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("E", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
 
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("U", "Usuario_Id"), OperadoresFiltros.Igual, New TField("E", "Usuario_Id"))
             .Where(New TField("E", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(3))
 
-            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.Menor_Igual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("E", "Usuario_id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
             ' The sort keys are declared only on the ticket query, the last one added to the
             ' union.

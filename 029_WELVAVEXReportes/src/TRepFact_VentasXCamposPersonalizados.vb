@@ -62,14 +62,14 @@ Public Class TRepFact_VentasXCamposPersonalizados
             'Where
             .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_ID")) 'JOINS
 
             ' Both bounds are inclusive and are compared as text, so Fecha_Inicio and
             ' Fecha_Fin must use the same separator-free format as the converted Fecha_ID.
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.SIN_SEPARACION), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.SIN_SEPARACION), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
@@ -102,8 +102,8 @@ Public Class TRepFact_VentasXCamposPersonalizados
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_ID"))
 
             ' Rows come sorted by branch name, then article name.
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.ASC)
-            .OrdenBy("A", "Articulo_Nombre", TipoOrden.ASC)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
         End With
     End Sub

@@ -37,14 +37,14 @@ Public Class TRepFact_VentasXCategoria
             .From(New TFrom("Categoria_Articulo", "C", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Inclusive on both ends and compared as YYYYMMDD text, the same format required
             ' of Fecha_Inicio and Fecha_Fin.
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Only the categories listed in _Param.Categorias are included.
-            .Where(New TField("E", "Categoria_id"), OperadoresFiltros.IN, New TConjunto(_Param.Categorias))
+            .Where(New TField("E", "Categoria_id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))

@@ -18,7 +18,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
     Protected Overrides Sub Generar_Query()
         ' All five key columns must match. Dropping one would pair lines with other invoices
         ' and multiply the totals.
-        Dim Join_ As New TJoin(TTipoJoin.InnerJoin, "factura_detalle", "B", True)
+        Dim Join_ As New TJoin(TTipoJoin.Inner, "factura_detalle", "B", True)
         With Join_
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
@@ -49,22 +49,22 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             'Rango de Sucursales
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Conjunto, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             '--Fecha de entrada
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' Style 112 gives yyyymmdd with the time removed. The strict upper bound is the
             ' day after Fecha_Fin, so invoices on Fecha_Fin itself are included.
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
-        Dim Join_Sucursal As New TJoin(TTipoJoin.InnerJoin, "Sucursal", "C", True)
+        Dim Join_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "C", True)
         With Join_Sucursal
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         End With
 
-        Dim Join_Zona As New TJoin(TTipoJoin.InnerJoin, "Zona", "D", True)
+        Dim Join_Zona As New TJoin(TTipoJoin.Inner, "Zona", "D", True)
         With Join_Zona
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
@@ -73,7 +73,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
 
         ' Nivel3 hangs off the branch, not the article. All three level ids must match because
         ' a Nivel3_Id alone is only matched together with its parent ids.
-        Dim Join_Nivel3 As New TJoin(TTipoJoin.InnerJoin, "Nivel3", "E", True)
+        Dim Join_Nivel3 As New TJoin(TTipoJoin.Inner, "Nivel3", "E", True)
         With Join_Nivel3
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             .Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
@@ -82,32 +82,32 @@ Public Class TRepFact_VentasXCategoriaArticulo
 
         End With
 
-        Dim Join_Articulo As New TJoin(TTipoJoin.InnerJoin, "Articulo", "F", True)
+        Dim Join_Articulo As New TJoin(TTipoJoin.Inner, "Articulo", "F", True)
         With Join_Articulo
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             .Where(New TField("A", "articulo_id"), OperadoresFiltros.Igual, New TField("F", "articulo_id"))
         End With
 
 
-        Dim Join_Departamento As New TJoin(TTipoJoin.InnerJoin, "Departamento", "I", True)
+        Dim Join_Departamento As New TJoin(TTipoJoin.Inner, "Departamento", "I", True)
         With Join_Departamento
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
             .Where(New TField("F", "Depto_Id"), OperadoresFiltros.Igual, New TField("I", "Depto_Id"))
         End With
 
-        Dim Join_Casas As New TJoin(TTipoJoin.InnerJoin, "Casa", "J", True)
+        Dim Join_Casas As New TJoin(TTipoJoin.Inner, "Casa", "J", True)
         With Join_Casas
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
             .Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("J", "Casa_Id"))
         End With
 
-        Dim Join_Marcas As New TJoin(TTipoJoin.InnerJoin, "Marca", "K", True)
+        Dim Join_Marcas As New TJoin(TTipoJoin.Inner, "Marca", "K", True)
         With Join_Marcas
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id"))
             .Where(New TField("F", "Marca_Id"), OperadoresFiltros.Igual, New TField("K", "Marca_Id"))
         End With
 
-        Dim Join_Categorias As New TJoin(TTipoJoin.InnerJoin, "Categoria_Articulo", "L", True)
+        Dim Join_Categorias As New TJoin(TTipoJoin.Inner, "Categoria_Articulo", "L", True)
         With Join_Categorias
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
             .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("L", "Categoria_Id"))
@@ -116,14 +116,14 @@ Public Class TRepFact_VentasXCategoriaArticulo
         ' Each subcategory level is keyed by its whole parent chain. Every deeper join repeats
         ' the ids above it, so the right row is picked even when level ids are reused under
         ' different parents.
-        Dim Join_SubCategorias As New TJoin(TTipoJoin.InnerJoin, "SubCategoria_Articulo", "M", True)
+        Dim Join_SubCategorias As New TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "M", True)
         With Join_SubCategorias
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("M", "Categoria_Id"))
             .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria_Id"))
         End With
 
-        Dim Join_SubCategorias2 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria2_Articulo", "N", True)
+        Dim Join_SubCategorias2 As New TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "N", True)
         With Join_SubCategorias2
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("N", "Emp_Id"))
             .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("N", "Categoria_Id"))
@@ -131,7 +131,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria2_Id"))
         End With
 
-        Dim Join_SubCategorias3 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria3_Articulo", "O", True)
+        Dim Join_SubCategorias3 As New TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "O", True)
         With Join_SubCategorias3
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("O", "Emp_Id"))
             .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("O", "Categoria_Id"))
@@ -140,7 +140,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria3_Id"))
         End With
 
-        Dim Join_SubCategorias4 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria4_Articulo", "P", True)
+        Dim Join_SubCategorias4 As New TJoin(TTipoJoin.Inner, "SubCategoria4_Articulo", "P", True)
         With Join_SubCategorias4
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
             .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("P", "Categoria_Id"))
@@ -150,7 +150,7 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria4_Id"))
         End With
 
-        Dim Join_Tipo_Articulo As New TJoin(TTipoJoin.InnerJoin, "Tipo_Articulo", "Q", True)
+        Dim Join_Tipo_Articulo As New TJoin(TTipoJoin.Inner, "Tipo_Articulo", "Q", True)
         With Join_Tipo_Articulo
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("Q", "Emp_Id"))
             .Where(New TField("F", "Tipo_Articulo_Id"), OperadoresFiltros.Igual, New TField("Q", "Tipo_Articulo_Id"))
@@ -167,12 +167,12 @@ Public Class TRepFact_VentasXCategoriaArticulo
         ' per-unit amount by quantity.
         Dim Venta As New TExpOperation(
             New TField("A.Detalle_Cantidad"),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TField("A.Detalle_Precio_Unitario"))
 
         Dim Descuento As New TExpOperation(
             New TField("A.Detalle_Cantidad"),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TField("A.Detalle_Descuento_Monto"))
 
         ' Net sales exclude tax. For example, 3 units at 10 with 1 discount per unit give
@@ -185,12 +185,12 @@ Public Class TRepFact_VentasXCategoriaArticulo
 
         Dim Impuesto As New TExpOperation(
             New TField("A.Detalle_Cantidad"),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TField("A.Detalle_Impuesto_Monto"))
 
         Dim Costo As New TExpOperation(
             New TField("A.Detalle_Cantidad"),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TField("A.Detalle_Costo_Unitario"))
 
         ' Profit is net sales minus cost. Tax is not subtracted.
@@ -203,12 +203,12 @@ Public Class TRepFact_VentasXCategoriaArticulo
         ' then equals the profit. With net 27 and cost 18: profit 9, margin 9 / 27 * 100 =
         ' 33.3. With net 0 and cost 5: margin -500.
         Dim Margen_Bruto As New TExpOperation(Ganancia,
-                                           OperacionExp.Division,
+                                           OperacionExp.Div,
                                            New TField(" ISNULL( NULLIF( (Sum(( A.Detalle_Cantidad * A.Detalle_Precio_Unitario) )  - Sum((A.Detalle_Cantidad * A.Detalle_Descuento_Monto) ) ),0),1)"))
 
 
         Dim Margen_Bruto_Porcentaje As New TExpOperation(Margen_Bruto,
-                                           OperacionExp.Multiplicacion,
+                                           OperacionExp.Mult,
                                             New TValue(100),
                                            "'% Margen'")
 
@@ -217,25 +217,25 @@ Public Class TRepFact_VentasXCategoriaArticulo
         ' only gives the column its name.
         Dim Venta_Bruta As New TExpOperation(
             New TSum(Venta),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TValue(1),
             "'Venta Bruta'")
 
         Dim Descuento_ As New TExpOperation(
             New TSum(Descuento),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TValue(1),
             "Descuento")
 
         Dim Impuesto_ As New TExpOperation(
             New TSum(Impuesto),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TValue(1),
             "Impuesto")
 
         Dim Costo_ As New TExpOperation(
             New TSum(Costo),
-            OperacionExp.Multiplicacion,
+            OperacionExp.Mult,
             New TValue(1),
             "'Costo Venta'")
 
@@ -310,20 +310,20 @@ Public Class TRepFact_VentasXCategoriaArticulo
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             'Casas Consultadas
-            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.Conjunto, New TConjunto(_Param.Casas))
-            .Where(New TField("F", "Marca_Id"), OperadoresFiltros.Conjunto, New TConjunto(_Param.Marcas))
+            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
+            .Where(New TField("F", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
             ' Category levels are filtered through the Consecutivo of the fourth-level row
             ' (P), not through the article's own columns.
-            .Where(New TField("P", "Consecutivo"), OperadoresFiltros.Conjunto, New TConjunto(_Param.CategoriaNiveles))
-            .Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.Conjunto, New TConjunto(_Param.TipoArticulos))
+            .Where(New TField("P", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Param.CategoriaNiveles))
+            .Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.En, New TConjunto(_Param.TipoArticulos))
 
             'Filtors de articulos
             If (Not String.IsNullOrEmpty(_Param.Articulos)) Then
-                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Conjunto, New TConjunto(_Param.Articulos))
+                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             Else
-                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.NoEsIgual, New TValue(""))
+                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
             End If
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             ' Every non-aggregated column in the select list must appear here. Adding a

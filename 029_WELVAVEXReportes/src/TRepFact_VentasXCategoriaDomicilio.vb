@@ -21,23 +21,23 @@ Public Class TRepFact_VentasXCategoriaDomicilio
 
         ' Left outer join, so a header with no detail lines still gives one row, with null detail
         ' columns.
-        Dim jVtaEnc As New TJoin(TTipoJoin.LeftOuterJoin, "factura_detalle", "B", True)
+        Dim jVtaEnc As New TJoin(TTipoJoin.Left, "factura_detalle", "B", True)
         With jVtaEnc
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igualacion, New TField("B", "TipoDoc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igualacion, New TField("B", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igualacion, New TField("B", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igualacion, New TField("B", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
         End With
         ' Factura_Devolucion is matched on Devolucion_Id, which links the header as a return to
         ' its original invoice columns in C.
-        Dim JDevolucion As New TJoin(TTipoJoin.LeftOuterJoin, "Factura_Devolucion", "C", True)
+        Dim JDevolucion As New TJoin(TTipoJoin.Left, "Factura_Devolucion", "C", True)
         With JDevolucion
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("C", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igualacion, New TField("C", "TipoDoc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igualacion, New TField("C", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igualacion, New TField("C", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igualacion, New TField("C", "Devolucion_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("C", "TipoDoc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("C", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("C", "Devolucion_Id"))
         End With
 
         'Encabezado
@@ -74,160 +74,160 @@ Public Class TRepFact_VentasXCategoriaDomicilio
             .From(New TFrom("Factura_Encabezado", "A", True))
             .From(jVtaEnc)
             .From(JDevolucion)
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.InConjunto, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Style 112 gives yyyymmdd text, which sorts like the date. The upper bound is the end
             ' date plus one day with a strict less-than, so the whole end day is included.
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorQue, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         'Sucursal y zona
-        Dim jOutSuc As New TJoin(TTipoJoin.LeftOuterJoin, "Sucursal", "C", True)
+        Dim jOutSuc As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
         ' In this outer query C is Sucursal. The C used for Factura_Devolucion lives only inside
         ' the header subquery, so the same alias does not clash.
         With jOutSuc
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("C", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igualacion, New TField("C", "Suc_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         End With
 
-        Dim jOutZona As New TJoin(TTipoJoin.LeftOuterJoin, "Zona", "D", True)
+        Dim jOutZona As New TJoin(TTipoJoin.Left, "Zona", "D", True)
         With jOutZona
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("D", "Emp_Id"))
-            .Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igualacion, New TField("D", "Zona_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
         End With
         ' Nivel3 is keyed by all three level ids of the branch, so a branch with a missing level
         ' finds no subzone and its columns stay null.
-        Dim jOutSubZona As New TJoin(TTipoJoin.LeftOuterJoin, "Nivel3", "E", True)
+        Dim jOutSubZona As New TJoin(TTipoJoin.Left, "Nivel3", "E", True)
         With jOutSubZona
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("E", "Emp_Id"))
-            .Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Igualacion, New TField("E", "Nivel3_Id"))
-            .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igualacion, New TField("E", "Nivel2_Id"))
-            .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igualacion, New TField("E", "Nivel1_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
+            .Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel2_Id"))
+            .Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
         End With
 
         'Casa
-        Dim jOutCasa As New TJoin(TTipoJoin.LeftOuterJoin, "Articulo", "F", True)
+        Dim jOutCasa As New TJoin(TTipoJoin.Left, "Articulo", "F", True)
         With jOutCasa
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("F", "Emp_Id"))
-            .Where(New TField("A", "articulo_id"), OperadoresFiltros.Igualacion, New TField("F", "articulo_id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            .Where(New TField("A", "articulo_id"), OperadoresFiltros.Igual, New TField("F", "articulo_id"))
         End With
-        Dim jOutC As New TJoin(TTipoJoin.LeftOuterJoin, "Casa", "G", True)
+        Dim jOutC As New TJoin(TTipoJoin.Left, "Casa", "G", True)
         With jOutC
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("G", "Emp_Id"))
-            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igualacion, New TField("G", "Casa_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("G", "Casa_Id"))
         End With
 
         'Cliente
-        Dim jOutCliente As New TJoin(TTipoJoin.InnerJoin, "Cliente", "H", True)
+        Dim jOutCliente As New TJoin(TTipoJoin.Inner, "Cliente", "H", True)
         With jOutCliente
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("H", "Emp_Id"))
-            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igualacion, New TField("H", "Cliente_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            .Where(New TField("A", "Cliente_Id"), OperadoresFiltros.Igual, New TField("H", "Cliente_Id"))
         End With
-        Dim jOutTipoCliente As New TJoin(TTipoJoin.LeftOuterJoin, "Tipo_Cliente", "I", True)
+        Dim jOutTipoCliente As New TJoin(TTipoJoin.Left, "Tipo_Cliente", "I", True)
         With jOutTipoCliente
-            .Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("I", "Emp_Id"))
-            .Where(New TField("H", "Tipo_Id"), OperadoresFiltros.Igualacion, New TField("I", "Tipo_Id"))
+            .Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+            .Where(New TField("H", "Tipo_Id"), OperadoresFiltros.Igual, New TField("I", "Tipo_Id"))
         End With
 
         'Relacion expreso
-        Dim jOutExpEnc As New TJoin(TTipoJoin.InnerJoin, "Exp_Factura_Express", "J", True)
+        Dim jOutExpEnc As New TJoin(TTipoJoin.Inner, "Exp_Factura_Express", "J", True)
         ' Joins on the *_Factura keys computed in the header subquery, so a return row is tied to
         ' the express order of the invoice it refunds, not to its own document number.
         With jOutExpEnc
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("J", "Emp_Id"))
-            .Where(New TField("A", "TipoDoc_id_Factura"), OperadoresFiltros.Igualacion, New TField("J", "TipoDoc_id"))
-            .Where(New TField("A", "Suc_Id_Factura"), OperadoresFiltros.Igualacion, New TField("J", "Suc_Id"))
-            .Where(New TField("A", "Caja_Id_Factura"), OperadoresFiltros.Igualacion, New TField("J", "Caja_Id"))
-            .Where(New TField("A", "Factura_Id_Factura"), OperadoresFiltros.Igualacion, New TField("J", "Factura_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+            .Where(New TField("A", "TipoDoc_id_Factura"), OperadoresFiltros.Igual, New TField("J", "TipoDoc_id"))
+            .Where(New TField("A", "Suc_Id_Factura"), OperadoresFiltros.Igual, New TField("J", "Suc_Id"))
+            .Where(New TField("A", "Caja_Id_Factura"), OperadoresFiltros.Igual, New TField("J", "Caja_Id"))
+            .Where(New TField("A", "Factura_Id_Factura"), OperadoresFiltros.Igual, New TField("J", "Factura_Id"))
         End With
 
-        Dim jOutExpOrdenEnc As New TJoin(TTipoJoin.InnerJoin, "Exp_Orden_Encabezado", "K", True)
+        Dim jOutExpOrdenEnc As New TJoin(TTipoJoin.Inner, "Exp_Orden_Encabezado", "K", True)
         With jOutExpOrdenEnc
-            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("K", "Emp_Id"))
-            .Where(New TField("J", "CC_Id"), OperadoresFiltros.Igualacion, New TField("K", "CC_Id"))
-            .Where(New TField("J", "Orden_Id"), OperadoresFiltros.Igualacion, New TField("K", "Orden_Id"))
+            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id"))
+            .Where(New TField("J", "CC_Id"), OperadoresFiltros.Igual, New TField("K", "CC_Id"))
+            .Where(New TField("J", "Orden_Id"), OperadoresFiltros.Igual, New TField("K", "Orden_Id"))
         End With
 
-        Dim jOutExpOrdenEnc_Par As New TJoin(TTipoJoin.InnerJoin, "Exp_Orden_Encabezado_Par", "K2", True)
+        Dim jOutExpOrdenEnc_Par As New TJoin(TTipoJoin.Inner, "Exp_Orden_Encabezado_Par", "K2", True)
         With jOutExpOrdenEnc_Par
-            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("K2", "Emp_Id"))
-            .Where(New TField("J", "CC_Id"), OperadoresFiltros.Igualacion, New TField("K2", "CC_Id"))
-            .Where(New TField("J", "Orden_Id"), OperadoresFiltros.Igualacion, New TField("K2", "Orden_Id"))
+            .Where(New TField("J", "Emp_Id"), OperadoresFiltros.Igual, New TField("K2", "Emp_Id"))
+            .Where(New TField("J", "CC_Id"), OperadoresFiltros.Igual, New TField("K2", "CC_Id"))
+            .Where(New TField("J", "Orden_Id"), OperadoresFiltros.Igual, New TField("K2", "Orden_Id"))
         End With
 
         ' Users are matched by login text against orden_usuario_registro, not by a numeric id.
-        Dim jOutUsuarioVendedor As New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario", "L", True)
+        Dim jOutUsuarioVendedor As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "L", True)
         With jOutUsuarioVendedor
-            .Where(New TField("K", "orden_usuario_registro"), OperadoresFiltros.Igualacion, New TField("L", "Usuario_Login"))
+            .Where(New TField("K", "orden_usuario_registro"), OperadoresFiltros.Igual, New TField("L", "Usuario_Login"))
         End With
 
-        Dim jOutUsuarioVendedor2 As New TJoin(TTipoJoin.InnerJoin, "Seg_Usuario", "L2", True)
+        Dim jOutUsuarioVendedor2 As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "L2", True)
         With jOutUsuarioVendedor2
-            .Where(New TField("K2", "orden_usuario_registro"), OperadoresFiltros.Igualacion, New TField("L2", "Usuario_Login"))
+            .Where(New TField("K2", "orden_usuario_registro"), OperadoresFiltros.Igual, New TField("L2", "Usuario_Login"))
         End With
 
         'Tablas SubNiveles
-        Dim jCategoria As New TJoin(TTipoJoin.LeftOuterJoin, "Categoria_Articulo", "M", True)
+        Dim jCategoria As New TJoin(TTipoJoin.Left, "Categoria_Articulo", "M", True)
         With jCategoria
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("M", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igualacion, New TField("M", "Categoria_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("M", "Categoria_Id"))
         End With
-        Dim jSubCategoria1 As New TJoin(TTipoJoin.LeftOuterJoin, "SubCategoria_Articulo", "N", True)
+        Dim jSubCategoria1 As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "N", True)
         With jSubCategoria1
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("N", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igualacion, New TField("N", "Categoria_Id"))
-            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igualacion, New TField("N", "SubCategoria_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("N", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("N", "Categoria_Id"))
+            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria_Id"))
         End With
-        Dim jSubCategoria2 As New TJoin(TTipoJoin.LeftOuterJoin, "SubCategoria2_Articulo", "O", True)
+        Dim jSubCategoria2 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "O", True)
         With jSubCategoria2
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("O", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igualacion, New TField("O", "Categoria_Id"))
-            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igualacion, New TField("O", "SubCategoria_Id"))
-            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igualacion, New TField("O", "SubCategoria2_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("O", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("O", "Categoria_Id"))
+            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria_Id"))
+            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria2_Id"))
         End With
-        Dim jSubCategoria3 As New TJoin(TTipoJoin.LeftOuterJoin, "SubCategoria3_Articulo", "P", True)
+        Dim jSubCategoria3 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "P", True)
         With jSubCategoria3
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("P", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igualacion, New TField("P", "Categoria_Id"))
-            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igualacion, New TField("P", "SubCategoria_Id"))
-            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igualacion, New TField("P", "SubCategoria2_Id"))
-            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igualacion, New TField("P", "SubCategoria3_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("P", "Categoria_Id"))
+            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria_Id"))
+            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria2_Id"))
+            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria3_Id"))
 
         End With
-        Dim jSubCategoria4 As New TJoin(TTipoJoin.LeftOuterJoin, "SubCategoria4_Articulo", "Q", True)
+        Dim jSubCategoria4 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "Q", True)
         With jSubCategoria4
-            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igualacion, New TField("Q", "Emp_Id"))
-            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igualacion, New TField("Q", "Categoria_Id"))
-            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igualacion, New TField("Q", "SubCategoria_Id"))
-            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igualacion, New TField("Q", "SubCategoria2_Id"))
-            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igualacion, New TField("Q", "SubCategoria3_Id"))
-            .Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Igualacion, New TField("Q", "SubCategoria4_Id"))
+            .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("Q", "Emp_Id"))
+            .Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("Q", "Categoria_Id"))
+            .Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("Q", "SubCategoria_Id"))
+            .Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("Q", "SubCategoria2_Id"))
+            .Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("Q", "SubCategoria3_Id"))
+            .Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("Q", "SubCategoria4_Id"))
         End With
 
         ' Inner join, so while commercial brands are enabled, rows whose Marca_Comercial_Id has no
         ' Marca_Comercial row are dropped.
         If SucEsMarcaComercial Then
-            j3 = New TJoin(TTipoJoin.InnerJoin, "Marca_Comercial", "R", True)
+            j3 = New TJoin(TTipoJoin.Inner, "Marca_Comercial", "R", True)
             With j3
-                .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igualacion, New TField("R", "Marca_Comercial_Id"))
+                .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TField("R", "Marca_Comercial_Id"))
             End With
         End If
 
         'Casos
         Dim cCodInterno As New TCase(New TIsNull(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Id")), New TField("F", "Articulo_Id"), "'ID Artículo'")
         cCodInterno.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Codigo_Principal"))
-        Dim ExpVentaTotal = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.MULTIPLICACION, New TField("A", "Detalle_Precio_Unitario"))
+        Dim ExpVentaTotal = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Mult, New TField("A", "Detalle_Precio_Unitario"))
         ' The discount is subtracted from the unit price, so this formula treats
         ' Detalle_Descuento_Monto as a per-unit amount.
         Dim ExpPrecioNeto = New TExpOperation(New TField("A", "Detalle_Precio_Unitario"), OperacionExp.RESTA, New TField("A", "Detalle_Descuento_Monto"), "'Precio Unitario'")
         ' Net sale of the line is quantity times discounted unit price. Example: 3 units at 20
         ' with discount 2 gives 54.
-        Dim ExpPrecioBruto = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.MULTIPLICACION, ExpPrecioNeto, "'Venta Total'")
-        Dim ExpCosto = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.MULTIPLICACION, New TField("A", "Detalle_Costo_Unitario"), "'Costo Total'")
+        Dim ExpPrecioBruto = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Mult, ExpPrecioNeto, "'Venta Total'")
+        Dim ExpCosto = New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Mult, New TField("A", "Detalle_Costo_Unitario"), "'Costo Total'")
         Dim ExpTotal_Ganancia = New TExpOperation(ExpPrecioBruto, OperacionExp.RESTA, ExpCosto, "Ganancia")
-        Dim ExpPrecio = New TExpOperation(ExpTotal_Ganancia, OperacionExp.DIVISION, ExpPrecioBruto)
-        Dim ExpMargen = New TExpOperation(ExpPrecio, OperacionExp.MULTIPLICACION, New TValue(100), "'% Margen'")
+        Dim ExpPrecio = New TExpOperation(ExpTotal_Ganancia, OperacionExp.Div, ExpPrecioBruto)
+        Dim ExpMargen = New TExpOperation(ExpPrecio, OperacionExp.Mult, New TValue(100), "'% Margen'")
 
         ' Labels the channel from Factura_Origen; values other than FA, EX and PU get an empty
         ' label.
@@ -318,14 +318,14 @@ Public Class TRepFact_VentasXCategoriaDomicilio
             .From(jSubCategoria3)
             .From(jSubCategoria4)
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igualacion, New TValue(_Param.Empresa))
-            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.InConjunto, New TConjunto(_Param.Casas))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             ' The category level filter is applied on the Consecutivo of the fourth subcategory
             ' level (Q).
-            .Where(New TField("Q", "Consecutivo"), OperadoresFiltros.InConjunto, New TConjunto(_Param.CategoriaNiveles))
-            .Where(New TField("I", "Tipo_id"), OperadoresFiltros.InConjunto, New TConjunto(_Param.TiposDeCliente))
-            .WhereOR(New TField("A", "Factura_Origen"), OperadoresFiltros.Igualacion, New TValue("EX"))
-            .WhereOR(New TField("A", "Factura_Origen"), OperadoresFiltros.Igualacion, New TValue("PU"))
+            .Where(New TField("Q", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Param.CategoriaNiveles))
+            .Where(New TField("I", "Tipo_id"), OperadoresFiltros.En, New TConjunto(_Param.TiposDeCliente))
+            .WhereOR(New TField("A", "Factura_Origen"), OperadoresFiltros.Igual, New TValue("EX"))
+            .WhereOR(New TField("A", "Factura_Origen"), OperadoresFiltros.Igual, New TValue("PU"))
 
             ' Must be the same expression as the Fecha column in the select, or SQL Server rejects
             ' the grouped query.

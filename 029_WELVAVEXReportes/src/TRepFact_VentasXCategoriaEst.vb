@@ -54,16 +54,16 @@ Public Class TRepFact_VentasXCategoriaEst : Inherits TReporteBase
 
             '4- Las condiciones para filtar por Tablas
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Fecha_ID is compared in date format, so both bounds are whole days and both are
             ' inclusive.
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
 
 
-            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.In, New TConjunto(_Param.Categorias))
+            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             ' The category is matched on company as well as id, so the same Categoria_Id belonging
             ' to another company does not join.
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))

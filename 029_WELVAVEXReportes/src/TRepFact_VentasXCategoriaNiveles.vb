@@ -23,7 +23,7 @@ Public Class TRepFact_VentasXCategoriaNiveles
 
         ' A detail line belongs to a header only when all five key parts match, so dropping any of
         ' them would pair lines with the wrong invoices.
-        Dim SQL_Detalle As New TJoin(TTipoJoin.InnerJoin, "factura_detalle", "B", True)
+        Dim SQL_Detalle As New TJoin(TTipoJoin.Inner, "factura_detalle", "B", True)
         With SQL_Detalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id")).
             Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id")).
@@ -54,18 +54,18 @@ Public Class TRepFact_VentasXCategoriaNiveles
             From(SQL_Detalle).
             Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa)).
              Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales)).
-            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Mayor_o_Igual_que, New TValue(_Param.Fecha_Inicio)).
-            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio)).
+            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
 
-        Dim SQL_Sucursal As New TJoin(TTipoJoin.InnerJoin, "Sucursal", "C", True)
+        Dim SQL_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "C", True)
         With SQL_Sucursal
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id")).
             Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         End With
 
-        Dim SQL_Zona As New TJoin(TTipoJoin.InnerJoin, "Zona", "D", True)
+        Dim SQL_Zona As New TJoin(TTipoJoin.Inner, "Zona", "D", True)
         With SQL_Zona
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id")).
             Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
@@ -75,7 +75,7 @@ Public Class TRepFact_VentasXCategoriaNiveles
         ' The region levels come from the branch (C), not from the item. Every join here is inner,
         ' so a line whose branch, zone, level, item or category row is missing drops out of the
         ' totals.
-        Dim SQL_Niveles3 As New TJoin(TTipoJoin.InnerJoin, "Nivel3", "E", True)
+        Dim SQL_Niveles3 As New TJoin(TTipoJoin.Inner, "Nivel3", "E", True)
         With SQL_Niveles3
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id")).
             Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id")).
@@ -83,38 +83,38 @@ Public Class TRepFact_VentasXCategoriaNiveles
             Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
         End With
 
-        Dim SQL_Niveles2 As New TJoin(TTipoJoin.InnerJoin, "Nivel2", "E1", True)
+        Dim SQL_Niveles2 As New TJoin(TTipoJoin.Inner, "Nivel2", "E1", True)
         With SQL_Niveles2
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E1", "Emp_Id")).
             Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("E1", "Nivel2_Id")).
             Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E1", "Nivel1_Id"))
         End With
 
-        Dim SQL_Articulos As New TJoin(TTipoJoin.InnerJoin, "Articulo", "F", True)
+        Dim SQL_Articulos As New TJoin(TTipoJoin.Inner, "Articulo", "F", True)
         With SQL_Articulos
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id")).
             Where(New TField("A", "articulo_id"), OperadoresFiltros.Igual, New TField("F", "articulo_id"))
         End With
 
-        Dim SQL_Departamento As New TJoin(TTipoJoin.InnerJoin, "Departamento", "G", True)
+        Dim SQL_Departamento As New TJoin(TTipoJoin.Inner, "Departamento", "G", True)
         With SQL_Departamento
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id")).
             Where(New TField("F", "Depto_Id"), OperadoresFiltros.Igual, New TField("G", "Depto_Id"))
         End With
 
-        Dim SQL_Casa As New TJoin(TTipoJoin.InnerJoin, "Casa", "H", True)
+        Dim SQL_Casa As New TJoin(TTipoJoin.Inner, "Casa", "H", True)
         With SQL_Casa
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id")).
             Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("H", "Casa_Id"))
         End With
 
-        Dim SQL_Marca As New TJoin(TTipoJoin.InnerJoin, "Marca", "I", True)
+        Dim SQL_Marca As New TJoin(TTipoJoin.Inner, "Marca", "I", True)
         With SQL_Marca
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id")).
             Where(New TField("F", "Marca_Id"), OperadoresFiltros.Igual, New TField("I", "Marca_Id"))
         End With
 
-        Dim SQL_Categoria As New TJoin(TTipoJoin.InnerJoin, "Categoria_Articulo", "J", True)
+        Dim SQL_Categoria As New TJoin(TTipoJoin.Inner, "Categoria_Articulo", "J", True)
         With SQL_Categoria
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id")).
             Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("J", "Categoria_Id"))
@@ -122,14 +122,14 @@ Public Class TRepFact_VentasXCategoriaNiveles
 
         ' Each category level is matched on its whole chain of parent ids. That keeps it from
         ' joining a same-numbered level under a different parent.
-        Dim SQL_SubCategoria As New TJoin(TTipoJoin.InnerJoin, "SubCategoria_Articulo", "K", True)
+        Dim SQL_SubCategoria As New TJoin(TTipoJoin.Inner, "SubCategoria_Articulo", "K", True)
         With SQL_SubCategoria
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id")).
             Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("K", "Categoria_Id")).
             Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("K", "SubCategoria_Id"))
         End With
 
-        Dim SQL_SubCategoria2 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria2_Articulo", "L", True)
+        Dim SQL_SubCategoria2 As New TJoin(TTipoJoin.Inner, "SubCategoria2_Articulo", "L", True)
         With SQL_SubCategoria2
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id")).
             Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("L", "Categoria_Id")).
@@ -137,7 +137,7 @@ Public Class TRepFact_VentasXCategoriaNiveles
             Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("L", "SubCategoria2_Id"))
         End With
 
-        Dim SQL_SubCategoria3 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria3_Articulo", "M", True)
+        Dim SQL_SubCategoria3 As New TJoin(TTipoJoin.Inner, "SubCategoria3_Articulo", "M", True)
         With SQL_SubCategoria3
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id")).
             Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("M", "Categoria_Id")).
@@ -146,7 +146,7 @@ Public Class TRepFact_VentasXCategoriaNiveles
             Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria3_Id"))
         End With
 
-        Dim SQL_SubCategoria4 As New TJoin(TTipoJoin.InnerJoin, "SubCategoria4_Articulo", "N", True)
+        Dim SQL_SubCategoria4 As New TJoin(TTipoJoin.Inner, "SubCategoria4_Articulo", "N", True)
         With SQL_SubCategoria4
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("N", "Emp_Id")).
             Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("N", "Categoria_Id")).
@@ -157,7 +157,7 @@ Public Class TRepFact_VentasXCategoriaNiveles
 
         End With
 
-        Dim SQL_TipoArticulo As New TJoin(TTipoJoin.InnerJoin, "Tipo_Articulo", "Q", True)
+        Dim SQL_TipoArticulo As New TJoin(TTipoJoin.Inner, "Tipo_Articulo", "Q", True)
         With SQL_TipoArticulo
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("Q", "Emp_Id")).
             Where(New TField("F", "Tipo_Articulo_Id"), OperadoresFiltros.Igual, New TField("Q", "Tipo_Articulo_Id"))
@@ -166,15 +166,15 @@ Public Class TRepFact_VentasXCategoriaNiveles
         ' Alias A here is the subquery, which exposes the detail columns under A. Example: 10
         ' units at 5.00 with 0.50 discount each and 3.00 cost each give gross 50, discount 5, net
         ' 45, cost 30, profit 15 and margin 33.33.
-        Dim Venta_Neta As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("A.Detalle_Precio_Unitario"))
-        Dim Descuento_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("A.Detalle_Descuento_Monto"))
+        Dim Venta_Neta As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TField("A.Detalle_Precio_Unitario"))
+        Dim Descuento_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TField("A.Detalle_Descuento_Monto"))
         ' Net sales is gross minus discount, and the discount amount is taken per unit. Tax is
         ' reported separately and is never subtracted from net sales or profit.
         Dim VentaxX As New TExpOperation(New TSum(Venta_Neta), OperacionExp.Resta, New TSum(Descuento_Total), "'Venta Neta'")
 
 
-        Dim Impuesto_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("A.Detalle_Impuesto_Monto"))
-        Dim Costo_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("A.Detalle_Costo_Unitario"))
+        Dim Impuesto_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TField("A.Detalle_Impuesto_Monto"))
+        Dim Costo_Total As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TField("A.Detalle_Costo_Unitario"))
 
         Dim Ganancia As New TExpOperation(VentaxX, OperacionExp.Resta, New TSum(Costo_Total), "Ganancia")
 
@@ -183,14 +183,14 @@ Public Class TRepFact_VentasXCategoriaNiveles
         ' When net sales in a group sum to zero, NULLIF turns the divisor into NULL and ISNULL
         ' replaces it with 1, so the margin becomes profit times 100 instead of a division error.
         ' This text must match the net sales expression in VentaxX.
-        Dim MargenPctTotal As New TExpOperation(Ganancia, OperacionExp.Division, New TField(" ISNULL( NULLIF( (Sum(( A.Detalle_Cantidad * A.Detalle_Precio_Unitario) )  - Sum(( A.Detalle_Cantidad * A.Detalle_Descuento_Monto) ) ),0),1)"))
-        Dim Margen As New TExpOperation(MargenPctTotal, OperacionExp.Multiplicacion, New TValue(100), "Margen")
+        Dim MargenPctTotal As New TExpOperation(Ganancia, OperacionExp.Div, New TField(" ISNULL( NULLIF( (Sum(( A.Detalle_Cantidad * A.Detalle_Precio_Unitario) )  - Sum(( A.Detalle_Cantidad * A.Detalle_Descuento_Monto) ) ),0),1)"))
+        Dim Margen As New TExpOperation(MargenPctTotal, OperacionExp.Mult, New TValue(100), "Margen")
 
         ' Multiplying an aggregate by 1 only attaches an alias to it. The value is unchanged.
-        Dim VentaBruta As New TExpOperation(New TSum(Venta_Neta), OperacionExp.Multiplicacion, New TValue(1), "'Venta Bruta'")
-        Dim Descuento As New TExpOperation(New TSum(Descuento_Total), OperacionExp.Multiplicacion, New TValue(1), "Descuento")
-        Dim Impuesto As New TExpOperation(New TSum(Impuesto_Total), OperacionExp.Multiplicacion, New TValue(1), "Impuesto")
-        Dim CostoVenta As New TExpOperation(New TSum(Costo_Total), OperacionExp.Multiplicacion, New TValue(1), "'Costo Venta'")
+        Dim VentaBruta As New TExpOperation(New TSum(Venta_Neta), OperacionExp.Mult, New TValue(1), "'Venta Bruta'")
+        Dim Descuento As New TExpOperation(New TSum(Descuento_Total), OperacionExp.Mult, New TValue(1), "Descuento")
+        Dim Impuesto As New TExpOperation(New TSum(Impuesto_Total), OperacionExp.Mult, New TValue(1), "Impuesto")
+        Dim CostoVenta As New TExpOperation(New TSum(Costo_Total), OperacionExp.Mult, New TValue(1), "'Costo Venta'")
 
         '--Query
         With _Query
@@ -253,8 +253,8 @@ Public Class TRepFact_VentasXCategoriaNiveles
             Where(New TField("F", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas)).
             Where(New TField("N", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Param.CategoriaNiveles)).
             Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.En, New TConjunto(_Param.TipoArticulos)).
-            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Mayor_o_Igual_que, New TValue(_Param.Fecha_Inicio)).
-            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1))).
+            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio)).
+            Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1))).
             GroupBy("", "Convert(varchar(10), A.Factura_Fecha, 103)").
             GroupBy("D", "Zona_Id").
             GroupBy("D", "Zona_Nombre").

@@ -29,12 +29,12 @@ Public Class TRepFact_VentasXCategoriaVendedor
 
         ' A detail line belongs to a header only when all five key columns match. Dropping one
         ' would attach lines from other documents, branches or registers that share a Factura_Id.
-        Dim FacturaDetalle As New TJoin(TTipoJoin.Left_Join, "Factura_Detalle", "B", True)
-        FacturaDetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("B", "Emp_Id"))
-        FacturaDetalle.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Equal, New TField("B", "TipoDoc_Id"))
-        FacturaDetalle.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TField("B", "Suc_Id"))
-        FacturaDetalle.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Equal, New TField("B", "Caja_Id"))
-        FacturaDetalle.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Equal, New TField("B", "Factura_Id"))
+        Dim FacturaDetalle As New TJoin(TTipoJoin.Left, "Factura_Detalle", "B", True)
+        FacturaDetalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        FacturaDetalle.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+        FacturaDetalle.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+        FacturaDetalle.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+        FacturaDetalle.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
 
         Dim Subq As New TQuery(_Transaccion.Conexion)
 
@@ -56,112 +56,112 @@ Public Class TRepFact_VentasXCategoriaVendedor
 
             ' Company, branch and date are filtered inside the subquery, so only matching headers
             ' reach the detail join and the catalog joins.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Style 112 renders the date as yyyymmdd without the time, so the comparison works by
             ' calendar day.
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
 
         'Join con Sucursal
-        Dim Sucursal As New TJoin(TTipoJoin.Left_Join, "Sucursal", "C", True)
-        Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("C", "Emp_Id"))
-        Sucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Equal, New TField("C", "Suc_Id"))
+        Dim Sucursal As New TJoin(TTipoJoin.Left, "Sucursal", "C", True)
+        Sucursal.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+        Sucursal.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
 
         'Join con Zona
-        Dim Zona As New TJoin(TTipoJoin.Left_Join, "Zona", "D", True)
-        Zona.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Equal, New TField("D", "Emp_Id"))
-        Zona.Where(New TField("C", "Zona_Id"), OperadoresFiltros.Equal, New TField("D", "Zona_Id"))
+        Dim Zona As New TJoin(TTipoJoin.Left, "Zona", "D", True)
+        Zona.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+        Zona.Where(New TField("C", "Zona_Id"), OperadoresFiltros.Igual, New TField("D", "Zona_Id"))
 
         'Join con Nivel3
-        Dim Nivel3 As New TJoin(TTipoJoin.Left_Join, "Nivel3", "E", True)
+        Dim Nivel3 As New TJoin(TTipoJoin.Left, "Nivel3", "E", True)
         ' The branch's Nivel1, Nivel2 and Nivel3 ids must all match for a Nivel3 name to appear;
         ' otherwise the name is NULL.
-        Nivel3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Equal, New TField("E", "Emp_Id"))
-        Nivel3.Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Equal, New TField("E", "Nivel3_Id"))
-        Nivel3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Equal, New TField("E", "Nivel2_Id"))
-        Nivel3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Equal, New TField("E", "Nivel1_Id"))
+        Nivel3.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+        Nivel3.Where(New TField("C", "Nivel3_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel3_Id"))
+        Nivel3.Where(New TField("C", "Nivel2_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel2_Id"))
+        Nivel3.Where(New TField("C", "Nivel1_Id"), OperadoresFiltros.Igual, New TField("E", "Nivel1_Id"))
 
         'Join con Articulo
-        Dim Articulo As New TJoin(TTipoJoin.Left_Join, "Articulo", "F", True)
-        Articulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("F", "Emp_Id"))
-        Articulo.Where(New TField("A", "articulo_id"), OperadoresFiltros.Equal, New TField("F", "articulo_id"))
+        Dim Articulo As New TJoin(TTipoJoin.Left, "Articulo", "F", True)
+        Articulo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+        Articulo.Where(New TField("A", "articulo_id"), OperadoresFiltros.Igual, New TField("F", "articulo_id"))
 
         'Join con Articulo_X_Proveedor
-        Dim ArticuloXProveedor As New TJoin(TTipoJoin.Left_Join, "articulo_X_proveedor", "G", True)
+        Dim ArticuloXProveedor As New TJoin(TTipoJoin.Left, "articulo_X_proveedor", "G", True)
 
-        ArticuloXProveedor.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("G", "Emp_Id"))
-        ArticuloXProveedor.Where(New TField("F", "articulo_id"), OperadoresFiltros.Equal, New TField("G", "articulo_id"))
-        ArticuloXProveedor.Where(New TField("G", "prov_principal"), OperadoresFiltros.Equal, New TValue(1))
+        ArticuloXProveedor.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+        ArticuloXProveedor.Where(New TField("F", "articulo_id"), OperadoresFiltros.Igual, New TField("G", "articulo_id"))
+        ArticuloXProveedor.Where(New TField("G", "prov_principal"), OperadoresFiltros.Igual, New TValue(1))
 
         'Join con Proveedor
-        Dim Proveedor As New TJoin(TTipoJoin.Left_Join, "Proveedor", "H", True)
-        Proveedor.Where(New TField("G", "Emp_Id"), OperadoresFiltros.Equal, New TField("H", "Emp_Id"))
-        Proveedor.Where(New TField("G", "Prov_Id"), OperadoresFiltros.Equal, New TField("H", "Prov_Id"))
+        Dim Proveedor As New TJoin(TTipoJoin.Left, "Proveedor", "H", True)
+        Proveedor.Where(New TField("G", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+        Proveedor.Where(New TField("G", "Prov_Id"), OperadoresFiltros.Igual, New TField("H", "Prov_Id"))
 
         'Join con Departamento
-        Dim Departamento As New TJoin(TTipoJoin.Left_Join, "Departamento", "I", True)
-        Departamento.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("I", "Emp_Id"))
-        Departamento.Where(New TField("F", "Depto_Id"), OperadoresFiltros.Equal, New TField("I", "Depto_Id"))
+        Dim Departamento As New TJoin(TTipoJoin.Left, "Departamento", "I", True)
+        Departamento.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+        Departamento.Where(New TField("F", "Depto_Id"), OperadoresFiltros.Igual, New TField("I", "Depto_Id"))
 
         'Join con Casa
-        Dim Casa As New TJoin(TTipoJoin.Left_Join, "Casa", "J", True)
-        Casa.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("J", "Emp_Id"))
-        Casa.Where(New TField("F", "Casa_Id"), OperadoresFiltros.Equal, New TField("J", "Casa_Id"))
+        Dim Casa As New TJoin(TTipoJoin.Left, "Casa", "J", True)
+        Casa.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+        Casa.Where(New TField("F", "Casa_Id"), OperadoresFiltros.Igual, New TField("J", "Casa_Id"))
 
         'Join con Marca
-        Dim Marca As New TJoin(TTipoJoin.Left_Join, "Marca", "K", True)
-        Marca.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("K", "Emp_Id"))
-        Marca.Where(New TField("F", "Marca_Id"), OperadoresFiltros.Equal, New TField("K", "Marca_Id"))
+        Dim Marca As New TJoin(TTipoJoin.Left, "Marca", "K", True)
+        Marca.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("K", "Emp_Id"))
+        Marca.Where(New TField("F", "Marca_Id"), OperadoresFiltros.Igual, New TField("K", "Marca_Id"))
 
         'Join con Categoria_Articulo
-        Dim CategoriaArticulo As New TJoin(TTipoJoin.Left_Join, "Categoria_Articulo", "L", True)
-        CategoriaArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("L", "Emp_Id"))
-        CategoriaArticulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Equal, New TField("L", "Categoria_Id"))
+        Dim CategoriaArticulo As New TJoin(TTipoJoin.Left, "Categoria_Articulo", "L", True)
+        CategoriaArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
+        CategoriaArticulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("L", "Categoria_Id"))
 
         'Join con SubCategoria_Articulo
-        Dim SubCategoriaArticulo As New TJoin(TTipoJoin.Left_Join, "SubCategoria_Articulo", "M", True)
+        Dim SubCategoriaArticulo As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "M", True)
         ' Each subcategory level joins on its full chain of parent ids. The same SubCategoria_Id
         ' under two different Categoria_Id values therefore resolves to different rows.
-        SubCategoriaArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("M", "Emp_Id"))
-        SubCategoriaArticulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Equal, New TField("M", "Categoria_Id"))
-        SubCategoriaArticulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Equal, New TField("M", "SubCategoria_Id"))
+        SubCategoriaArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
+        SubCategoriaArticulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("M", "Categoria_Id"))
+        SubCategoriaArticulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("M", "SubCategoria_Id"))
 
         'Join con SubCategoria2_Articulo
-        Dim SubCategoria2Articulo As New TJoin(TTipoJoin.Left_Join, "SubCategoria2_Articulo", "N", True)
-        SubCategoria2Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("N", "Emp_Id"))
-        SubCategoria2Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Equal, New TField("N", "Categoria_Id"))
-        SubCategoria2Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Equal, New TField("N", "SubCategoria_Id"))
-        SubCategoria2Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Equal, New TField("N", "SubCategoria2_Id"))
+        Dim SubCategoria2Articulo As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "N", True)
+        SubCategoria2Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("N", "Emp_Id"))
+        SubCategoria2Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("N", "Categoria_Id"))
+        SubCategoria2Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria_Id"))
+        SubCategoria2Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("N", "SubCategoria2_Id"))
 
         'Join con SubCategoria3_Articulo
-        Dim SubCategoria3Articulo As New TJoin(TTipoJoin.Left_Join, "SubCategoria3_Articulo", "O", True)
-        SubCategoria3Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("O", "Emp_Id"))
-        SubCategoria3Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Equal, New TField("O", "Categoria_Id"))
-        SubCategoria3Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Equal, New TField("O", "SubCategoria_Id"))
-        SubCategoria3Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Equal, New TField("O", "SubCategoria2_Id"))
-        SubCategoria3Articulo.Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Equal, New TField("O", "SubCategoria3_Id"))
+        Dim SubCategoria3Articulo As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "O", True)
+        SubCategoria3Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("O", "Emp_Id"))
+        SubCategoria3Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("O", "Categoria_Id"))
+        SubCategoria3Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria_Id"))
+        SubCategoria3Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria2_Id"))
+        SubCategoria3Articulo.Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("O", "SubCategoria3_Id"))
 
         'Join con Subcategoria4_Articulo
-        Dim SubCategoria4Articulo As New TJoin(TTipoJoin.Left_Join, "SubCategoria4_Articulo", "P", True)
-        SubCategoria4Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("P", "Emp_Id"))
-        SubCategoria4Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Equal, New TField("P", "Categoria_Id"))
-        SubCategoria4Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Equal, New TField("P", "SubCategoria_Id"))
-        SubCategoria4Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Equal, New TField("P", "SubCategoria2_Id"))
-        SubCategoria4Articulo.Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Equal, New TField("P", "SubCategoria3_Id"))
-        SubCategoria4Articulo.Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Equal, New TField("P", "SubCategoria4_Id"))
+        Dim SubCategoria4Articulo As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "P", True)
+        SubCategoria4Articulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("P", "Emp_Id"))
+        SubCategoria4Articulo.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("P", "Categoria_Id"))
+        SubCategoria4Articulo.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria_Id"))
+        SubCategoria4Articulo.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria2_Id"))
+        SubCategoria4Articulo.Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria3_Id"))
+        SubCategoria4Articulo.Where(New TField("F", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("P", "SubCategoria4_Id"))
 
         'Join con Tipo_Articulo
-        Dim TipoArticulo As New TJoin(TTipoJoin.Left_Join, "Tipo_Articulo", "Q", True)
-        TipoArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Equal, New TField("Q", "Emp_Id"))
-        TipoArticulo.Where(New TField("F", "Tipo_Articulo_Id"), OperadoresFiltros.Equal, New TField("Q", "Tipo_Articulo_Id"))
+        Dim TipoArticulo As New TJoin(TTipoJoin.Left, "Tipo_Articulo", "Q", True)
+        TipoArticulo.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("Q", "Emp_Id"))
+        TipoArticulo.Where(New TField("F", "Tipo_Articulo_Id"), OperadoresFiltros.Igual, New TField("Q", "Tipo_Articulo_Id"))
 
         'Join con Vendedor
-        Dim Vendedor As New TJoin(TTipoJoin.Left_Join, "Vendedor", "R", True)
-        Vendedor.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TField("R", "Emp_Id"))
-        Vendedor.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Equal, New TField("R", "Vendedor_Id"))
+        Dim Vendedor As New TJoin(TTipoJoin.Left, "Vendedor", "R", True)
+        Vendedor.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("R", "Emp_Id"))
+        Vendedor.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("R", "Vendedor_Id"))
 
         'Caso Proveedor
         Dim CasoProveedor As New TCase(New TIsNull(New TField("H", "Prov_Nombre"), New TValue("")), New TField("H", "Prov_Nombre"), "Proveedor")
@@ -171,17 +171,17 @@ Public Class TRepFact_VentasXCategoriaVendedor
         CasoCodPrincipal.AddWhen(New TField("F", "Articulo_Codigo_Principal"), New TField("F", "Articulo_Codigo_Principal"))
 
         'Campos Calculados
-        Dim VentaTotal As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TExpOperation(New TField("A.Detalle_Precio_Unitario"), OperacionExp.Resta, New TField("A.Detalle_Descuento_Monto")), "'Venta Total'")
-        Dim CostoTotal As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("A.Detalle_Costo_Unitario"), "'Costo Total'")
+        Dim VentaTotal As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TExpOperation(New TField("A.Detalle_Precio_Unitario"), OperacionExp.Resta, New TField("A.Detalle_Descuento_Monto")), "'Venta Total'")
+        Dim CostoTotal As New TExpOperation(New TField("A.Detalle_Cantidad"), OperacionExp.Mult, New TField("A.Detalle_Costo_Unitario"), "'Costo Total'")
         Dim Ganancia As New TExpOperation(VentaTotal, OperacionExp.Resta, CostoTotal, "Ganancia")
 
         ' The divisor is the same sale amount written out. NULLIF turns a zero sale into NULL and
         ' ISNULL replaces it with 1, so a zero-sale line divides by 1 instead of raising a
         ' divide-by-zero error.
-        Dim Margen As New TExpOperation(Ganancia, OperacionExp.Division, New TField(" ISNULL( NULLIF( (( A.Detalle_Cantidad * A.Detalle_Precio_Unitario)   - ( A.Detalle_Cantidad * A.Detalle_Descuento_Monto)  ),0),1)"))
+        Dim Margen As New TExpOperation(Ganancia, OperacionExp.Div, New TField(" ISNULL( NULLIF( (( A.Detalle_Cantidad * A.Detalle_Precio_Unitario)   - ( A.Detalle_Cantidad * A.Detalle_Descuento_Monto)  ),0),1)"))
         ' Example: sale 18 and unit cost 6 on 2 units give cost 12, profit 6, and margin 6 / 18 ×
         ' 100 ≈ 33.3.
-        Dim RMargen As New TExpOperation(Margen, OperacionExp.Multiplicacion, New TValue(100), "'% Margen'")
+        Dim RMargen As New TExpOperation(Margen, OperacionExp.Mult, New TValue(100), "'% Margen'")
 
         'Caso Canal
         Dim Canal As New TCase(New TField("A", "Factura_Origen"), New TValue(""), "Canal")
@@ -253,24 +253,24 @@ Public Class TRepFact_VentasXCategoriaVendedor
             .From(TipoArticulo)
             .From(Vendedor)
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Equal, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' These filters in the WHERE clause on F, P and the item type require a matching
             ' article row. Lines whose article or SubCategoria4_Articulo row is absent are
             ' dropped, even though those joins are left joins.
-            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
-            .Where(New TField("F", "Marca_Id"), OperadoresFiltros.In, New TConjunto(_Param.Marcas))
+            .Where(New TField("F", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
+            .Where(New TField("F", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
             ' Category selection filters on SubCategoria4_Articulo.Consecutivo, so only the
             ' deepest level is matched against _Param.CategoriaNiveles.
-            .Where(New TField("P", "Consecutivo"), OperadoresFiltros.In, New TConjunto(_Param.CategoriaNiveles))
-            .Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.In, New TConjunto(_Param.TipoArticulos))
+            .Where(New TField("P", "Consecutivo"), OperadoresFiltros.En, New TConjunto(_Param.CategoriaNiveles))
+            .Where(New TField("F", "Tipo_Articulo_id"), OperadoresFiltros.En, New TConjunto(_Param.TipoArticulos))
             ' The outer query repeats the company and date bounds from the subquery.
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Convert(varchar(10), A.Factura_Fecha, 112)"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' The article filter is optional: an empty or Nothing list leaves every article in.
             ' The other lists are always applied.
             If Not String.IsNullOrEmpty(_Param.Articulos) Then
-                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("F", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Sort order is date, zone name, branch, then each category level down to the article.

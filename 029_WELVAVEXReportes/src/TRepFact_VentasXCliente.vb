@@ -74,12 +74,12 @@ Public Class TRepFact_VentasXCliente
             ' Emp_id equalities below, so all three belong to one company.
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             If Not _Param.TodosClientes Then
-                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Clientes))
+                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(_Param.Clientes))
             End If
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
             ' The branch list is always applied; unlike customers, it has no all-branches option.
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             ' Documents with TipoDoc_id 0 are left out of both the closed and the open part.
@@ -89,8 +89,8 @@ Public Class TRepFact_VentasXCliente
             ' The date is turned into a yyyyMMdd string, so Fecha_Inicio and Fecha_Fin must be
             ' passed in that same form. Such strings sort in date order, and since the time of day
             ' is dropped, both end days are included in full.
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_O_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         With Q2
@@ -115,18 +115,18 @@ Public Class TRepFact_VentasXCliente
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             If Not _Param.TodosClientes Then
-                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Clientes))
+                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(_Param.Clientes))
             End If
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_O_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Ordering is set only on the last query added to the union; Q1 carries none.
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
@@ -172,19 +172,19 @@ Public Class TRepFact_VentasXCliente
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             If Not _Param.TodosClientes Then
-                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Clientes))
+                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(_Param.Clientes))
             End If
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
 
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_O_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
         With Q2
@@ -212,18 +212,18 @@ Public Class TRepFact_VentasXCliente
 
             .Where(New TField("C", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             If Not _Param.TodosClientes Then
-                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Clientes))
+                .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(_Param.Clientes))
             End If
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("C", "Emp_id"))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.Igual, New TField("C", "Cliente_Id"))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_O_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
 

@@ -34,7 +34,7 @@ Public Class TRepFact_VentasXClienteArticulo
                 ' longer than 3 digits, or invoice ids longer than 10, do not fit these varchar
                 ' lengths.
                 .Selected(New WELVAVEX.AccesoDatos.TField("", "convert(varchar(3),a.suc_id) + '-' + convert(varchar(3),a.caja_id) + '-' +convert(varchar(10),a.factura_id)", "Factura_id"))
-                .Selected(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_fecha"), AccesoDatos.FormatoFechas.FechaCorta, "Factura_fecha"))
+                .Selected(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_fecha"), AccesoDatos.FormatoFechas.ddMMYYYY, "Factura_fecha"))
 
                 .From(New WELVAVEX.AccesoDatos.TFrom("Factura_Encabezado", "A", True))
                 .From(New WELVAVEX.AccesoDatos.TFrom("Factura_detalle", "B", True))
@@ -56,19 +56,19 @@ Public Class TRepFact_VentasXClienteArticulo
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("D", "Articulo_Id"))
 
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
                 ' An empty Clientes string adds no filter, so all clients are included. The same
                 ' rule applies to Articulos.
                 If _Param.Clientes <> "" Then
-                    .Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Clientes))
+                    .Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Clientes))
                 End If
                 If _Param.Articulos <> "" Then
-                    .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Articulos))
+                    .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Articulos))
                 End If
 
                 ' Both ends are inclusive and compared against the invoice date in text form.
-                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
-                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
+                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
+                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
             End With
 
         Else
@@ -97,16 +97,16 @@ Public Class TRepFact_VentasXClienteArticulo
                 .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("D", "Articulo_Id"))
 
                 .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-                .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+                .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
                 If _Param.Clientes <> "" Then
-                    .Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Clientes))
+                    .Where(New WELVAVEX.AccesoDatos.TField("A", "Cliente_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Clientes))
                 End If
                 If _Param.Articulos <> "" Then
-                    .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.In, New WELVAVEX.AccesoDatos.TConjunto(_Param.Articulos))
+                    .Where(New WELVAVEX.AccesoDatos.TField("B", "Articulo_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Articulos))
                 End If
 
-                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
-                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
+                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
+                .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Factura_Fecha")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
 
             End With
         End If

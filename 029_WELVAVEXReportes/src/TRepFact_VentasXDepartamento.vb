@@ -45,15 +45,15 @@ Public Class TRepFact_VentasXDepartamento
             .From(New TFrom("Departamento", "SB", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.ANSI), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.ANSI), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Statistics rows must belong to the same company and branch as the selected branch.
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_id"))
             ' Only departments listed in _Param.Departamentos appear. A department is matched on
             ' both company and Depto_ID.
-            .Where(New TField("SB", "Depto_ID"), OperadoresFiltros.In, New TConjunto(_Param.Departamentos))
+            .Where(New TField("SB", "Depto_ID"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
             .Where(New TField("SB", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             .Where(New TField("SB", "Depto_ID"), OperadoresFiltros.Igual, New TField("E", "Depto_ID"))
 

@@ -46,15 +46,15 @@ Public Class TRepFact_VentasXDepartamentoDeta
 
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FormatoLargo), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FormatoLargo), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' The department filter applies to the article's own department, and D is reached
             ' through the article, not through the statistics rows.
-            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Departamentos))
+            .Where(New TField("A", "Depto_Id"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
             ' Statistics rows with Estadistica_Costo below 1, such as zero-cost rows, are left out
             ' of every total.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.Mayor_igual, New TValue(1))
+            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
 
 
             ' Emp_Id is matched on every join so articles and departments of another company are

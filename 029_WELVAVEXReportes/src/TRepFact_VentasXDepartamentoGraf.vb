@@ -41,12 +41,12 @@ Public Class TRepFact_VentasXDepartamentoGraf
 
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both bounds are inclusive and are compared with Fecha_Id as formatted by
             ' FormatoLargo, so Fecha_Inicio and Fecha_Fin must be given in that same format.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FormatoLargo), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.FormatoLargo), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("D", "Depto_Id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Departamentos))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("D", "Depto_Id"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
 
 
             ' Every join also matches Emp_Id, so a branch or department id from another company

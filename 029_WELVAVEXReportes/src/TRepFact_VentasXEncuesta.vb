@@ -35,14 +35,14 @@ Public Class TRepFact_VentasXEncuesta
             ' Where
             '==============================
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             ' Comparing the date as yyyyMMdd text drops the time of day, so answers from any
             ' hour of the end date still fall inside the range.
-            .Where(New TDateTOString(New TField("E", "Detalle_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Detalle_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Detalle_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Detalle_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ''==============================
             '' Order BY

@@ -47,21 +47,21 @@ Public Class TRepFact_VentasXExistenciaABC
 
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("AXC", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("AXC", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             ' Only articles whose class for the branch is in Rotaciones are kept.
-            .Where(New TField("AXC", "AxC_ABC"), OperadoresFiltros.Incluido, New TConjunto(_Param.Rotaciones))
+            .Where(New TField("AXC", "AxC_ABC"), OperadoresFiltros.En, New TConjunto(_Param.Rotaciones))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXC", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXC", "Articulo_Id"))
             ' An empty article list adds no filter, so every article in the chosen classes is
             ' reported.
             If _Param.Articulos <> "" Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Incluido, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.FormatoLargo), OperadoresFiltros.Mayor_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.FormatoLargo), OperadoresFiltros.Menor_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("AXC", "Emp_ID"))
             .Where(New TField("E", "Suc_id"), OperadoresFiltros.Igual, New TField("AXC", "Suc_id"))

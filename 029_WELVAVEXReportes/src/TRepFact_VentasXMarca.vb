@@ -51,30 +51,30 @@ Public Class TRepFact_VentasXMarca
             .From(New TFrom("Estadistica_Vta_Dia_Marca", "E", True))
             .From(New TFrom("Marca", "M", True))
 
-            .Where(New TField("Emp", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("S", "Emp_id"), OperadoresFiltros.Equal, New TField("Emp", "Emp_id"))
+            .Where(New TField("Emp", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("Emp", "Emp_id"))
 
 
             ' Both date bounds are inclusive on Fecha_Id, so a one-day range has the same start
             ' and end.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.Ingles), OperadoresFiltros.GreaterEqual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.Ingles), OperadoresFiltros.LessEqual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("E", "Emp_id"), OperadoresFiltros.Equal, New TField("S", "Emp_id"))
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Equal, New TField("S", "Suc_Id"))
+            .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' Brands are matched on company as well as Marca_id, so a brand with the same id in
             ' another company is not joined.
-            .Where(New TField("M", "Emp_id"), OperadoresFiltros.Equal, New TField("E", "Emp_id"))
-            .Where(New TField("M", "Marca_id"), OperadoresFiltros.Equal, New TField("E", "Marca_id"))
+            .Where(New TField("M", "Emp_id"), OperadoresFiltros.Igual, New TField("E", "Emp_id"))
+            .Where(New TField("M", "Marca_id"), OperadoresFiltros.Igual, New TField("E", "Marca_id"))
             ' Only brands listed in _Param.Marcas are reported.
-            .Where(New TField("M", "Marca_id"), OperadoresFiltros.In, New TConjunto(_Param.Marcas))
+            .Where(New TField("M", "Marca_id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
 
 
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascending)
-            .OrdenBy("E", "Fecha_Id", TipoOrden.Ascending)
-            .OrdenBy("M", "Marca_Nombre", TipoOrden.Ascending)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("E", "Fecha_Id", TipoOrden.Ascendente)
+            .OrdenBy("M", "Marca_Nombre", TipoOrden.Ascendente)
 
 
         End With

@@ -52,26 +52,26 @@ Public Class TRepFact_VentasXProveedor
 
             ' The company filter is on the statistics rows. The branch and company tables are tied
             ' to it through Emp_ID.
-            .Where(New TField("E", "Emp_id"), OperadoresFiltros.Equal, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Equal, New TField("EM", "Emp_ID"))
+            .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
 
             ' Both date bounds are inclusive. Fecha_ID is filtered but not selected, so days are
             ' not split out.
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.Ingles), OperadoresFiltros.GreaterEqual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.Ingles), OperadoresFiltros.LessEqual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("E", "Emp_ID"), OperadoresFiltros.Equal, New TField("S", "Emp_ID"))
-            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Equal, New TField("S", "Suc_ID"))
+            .Where(New TField("E", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
+            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
 
             ' Only suppliers listed in _Param.Proveedores are reported, matched on company as well
             ' as Prov_ID.
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.In, New TConjunto(_Param.Proveedores))
-            .Where(New TField("P", "Emp_ID"), OperadoresFiltros.Equal, New TField("E", "Emp_ID"))
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.Equal, New TField("E", "Prov_ID"))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
+            .Where(New TField("P", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.Igual, New TField("E", "Prov_ID"))
 
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascending)
-            .OrdenBy("P", "Prov_Nombre", TipoOrden.Ascending)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("P", "Prov_Nombre", TipoOrden.Ascendente)
 
         End With
     End Sub

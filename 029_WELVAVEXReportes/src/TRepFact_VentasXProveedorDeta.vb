@@ -57,7 +57,7 @@ Public Class TRepFact_VentasXProveedorDeta : Inherits TReporteBase
         Dim E_Cantidad = New TCase(New TField("E", "Estadistica_Cantidad_Lineas"), New TField("E", "Estadistica_Cantidad_Lineas"), "Estadistica_Cantidad_Lineas")
         E_Cantidad.AddWhen(New TValue(0), New TValue(1))
 
-        Dim Precio As New TExpOperation(E_Precio, OperacionExp.Division, E_Cantidad, "Precio")
+        Dim Precio As New TExpOperation(E_Precio, OperacionExp.Div, E_Cantidad, "Precio")
         ' Venta_Total is precio - descuento + gasto + impuesto; for example, 100 - 10 + 5 + 7 =
         ' 102.
         Dim Venta_Neta As New TExpOperation(E_Precio, OperacionExp.Resta, E_Descuento, "Venta_Neta")
@@ -103,20 +103,20 @@ Public Class TRepFact_VentasXProveedorDeta : Inherits TReporteBase
             .Where(New TField("EM", "Emp_ID"), OperadoresFiltros.Igual, New TField("AP", "Emp_ID"))
 
 
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
 
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.In, New TConjunto(_Param.Proveedores))
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.In, New TField("AP", "Prov_ID"))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.En, New TField("AP", "Prov_ID"))
 
-            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.In, New TField("A", "Articulo_ID"))
+            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.En, New TField("A", "Articulo_ID"))
             ' This branch takes articles linked to a supplier directly: the sold article itself
             ' appears in Articulo_x_Proveedor.
-            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.In, New TField("AP", "Articulo_ID"))
+            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.En, New TField("AP", "Articulo_ID"))
 
 
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -156,20 +156,20 @@ Public Class TRepFact_VentasXProveedorDeta : Inherits TReporteBase
             .Where(New TField("EM", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
             .Where(New TField("EM", "Emp_ID"), OperadoresFiltros.Igual, New TField("AP", "Emp_ID"))
 
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
 
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.In, New TConjunto(_Param.Proveedores))
-            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.In, New TField("AP", "Prov_ID"))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
+            .Where(New TField("P", "Prov_ID"), OperadoresFiltros.En, New TField("AP", "Prov_ID"))
 
-            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.In, New TField("A", "Articulo_ID"))
+            .Where(New TField("E", "Articulo_ID"), OperadoresFiltros.En, New TField("A", "Articulo_ID"))
             ' This branch takes child articles. The supplier link goes through
             ' Articulo_Codigo_Padre, so a child's sales are listed under its parent's supplier.
-            .Where(New TField("A", "Articulo_Codigo_Padre"), OperadoresFiltros.In, New TField("AP", "Articulo_ID"))
+            .Where(New TField("A", "Articulo_Codigo_Padre"), OperadoresFiltros.En, New TField("AP", "Articulo_ID"))
 
 
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.date), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_ID"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             '5- El cmapo por el cual se debe ordernar
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)

@@ -44,18 +44,18 @@ Public Class TRepFact_VentasXSubcategoria
             ' function argument; a'b is passed as a''b.
             .From(New TFrom(String.Concat("FN_Tabla_Sucursal('", LiteralSql(_Param.Categorias), "')"), "C", False))
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Fecha_Id becomes a fixed-width year-month-day string, so the text comparison follows
             ' date order. Fecha_Inicio and Fecha_Fin must use that format, and both bounds are
             ' inclusive.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
             ' The tables are only listed in From, so these equalities are the joins; dropping one
             ' pairs unrelated rows and inflates every sum.
             .Where(New TField("E", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             .Where(New TField("CA", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
-            .Where(New TField("CA", "Categoria_ID"), OperadoresFiltros.In, New TConjunto(_Param.Categorias))
+            .Where(New TField("CA", "Categoria_ID"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             .Where(New TField("CA", "Categoria_ID"), OperadoresFiltros.Igual, New TField("E", "Categoria_ID"))
             ' A subcategory row is matched on company, category and subcategory id together, so
             ' each subcategory is counted only under its own category.

@@ -54,19 +54,19 @@ Public Class TRepFact_VentasXSubcategoriaDetallado
 
 
             .Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-            .Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.IN, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
-            .Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.IN, New WELVAVEX.AccesoDatos.TConjunto(_Param.Categorias))
+            .Where(New WELVAVEX.AccesoDatos.TField("S", "Suc_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New WELVAVEX.AccesoDatos.TField("A", "Categoria_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Categorias))
             ' Both ends of the range are inclusive. The bounds are compared with Fecha_Id
             ' converted to text, so they must be given in that same text form.
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("E", "Fecha_Id")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("E", "Fecha_Id")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("E", "Fecha_Id")), WELVAVEX.AccesoDatos.OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("E", "Fecha_Id")), WELVAVEX.AccesoDatos.OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
             .Where(New WELVAVEX.AccesoDatos.TField("E", "Emp_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("S", "Emp_ID"))
             .Where(New WELVAVEX.AccesoDatos.TField("E", "Suc_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("S", "Suc_ID"))
             .Where(New WELVAVEX.AccesoDatos.TField("E", "Emp_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"))
             .Where(New WELVAVEX.AccesoDatos.TField("E", "Articulo_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Articulo_ID"))
 
             .Where(New WELVAVEX.AccesoDatos.TField("CA", "Emp_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Emp_ID"))
-            .Where(New WELVAVEX.AccesoDatos.TField("CA", "Categoria_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.IN, New WELVAVEX.AccesoDatos.TConjunto(_Param.Categorias))
+            .Where(New WELVAVEX.AccesoDatos.TField("CA", "Categoria_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Categorias))
             .Where(New WELVAVEX.AccesoDatos.TField("CA", "Categoria_ID"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TField("A", "Categoria_ID"))
 
             ' SB is matched to A on company, category and subcategory together. A SubCategoria_ID

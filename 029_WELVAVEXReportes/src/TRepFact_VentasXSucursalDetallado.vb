@@ -30,13 +30,13 @@ Public Class TRepFact_VentasXSucursalDetallado
 
         ' Parameters are passed without names, so their order must match the procedure's:
         ' company, branches as one string, start date, end date.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
 
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
 
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
 
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
 
     End Sub
 

@@ -43,11 +43,11 @@ Public Class TRepFact_VentasXSucursalResDia
             .From(New TFrom("Sucursal", "S"))
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E"))
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The string comparison follows date order only because the format is fixed-width
             ' year-month-day; both bounds are inclusive.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
             ' With the tables only listed in From, these equalities are the join; dropping one
             ' pairs every branch with every statistic row.
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))

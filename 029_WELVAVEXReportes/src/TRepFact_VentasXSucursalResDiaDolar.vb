@@ -52,13 +52,13 @@ Public Class TRepFact_VentasXSucursalResDiaDolar
 
 
         ' Each amount is divided by the rate of its own record, so 100000 at rate 500 becomes 200.
-        E1 = New TExpOperation(New TField("E", "Estadistica_Precio_Gravado"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
-        E2 = New TExpOperation(New TField("E", "Estadistica_Precio_Exento"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
-        E3 = New TExpOperation(New TField("E", "Estadistica_Descuento"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
+        E1 = New TExpOperation(New TField("E", "Estadistica_Precio_Gravado"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
+        E2 = New TExpOperation(New TField("E", "Estadistica_Precio_Exento"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
+        E3 = New TExpOperation(New TField("E", "Estadistica_Descuento"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
 
-        E4 = New TExpOperation(New TField("E", "Estadistica_Impuesto"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
-        E5 = New TExpOperation(New TField("E", "Estadistica_Gasto"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
-        E6 = New TExpOperation(New TField("E", "Estadistica_Servicio"), OperacionExp.Division, New TField("E", "Estadistica_Tipo_Cambio"))
+        E4 = New TExpOperation(New TField("E", "Estadistica_Impuesto"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
+        E5 = New TExpOperation(New TField("E", "Estadistica_Gasto"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
+        E6 = New TExpOperation(New TField("E", "Estadistica_Servicio"), OperacionExp.Div, New TField("E", "Estadistica_Tipo_Cambio"))
 
 
         ' A rate of 0 yields 0 instead of a division by zero, so that record adds nothing to the
@@ -110,18 +110,18 @@ Public Class TRepFact_VentasXSucursalResDiaDolar
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E", True))
 
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' This is the same inclusive whole-day range as the totals report.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Ig, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Ig, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Ig, New TField("S", "Emp_Id"))
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Ig, New TField("S", "Suc_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' Rows are sorted by branch name, then by date within each branch.
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.ASC)
-            .OrdenBy("E", "Fecha_Id", TipoOrden.ASC)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+            .OrdenBy("E", "Fecha_Id", TipoOrden.Ascendente)
 
         End With
     End Sub

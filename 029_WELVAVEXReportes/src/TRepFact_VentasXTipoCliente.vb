@@ -45,12 +45,12 @@ Public Class TRepFact_VentasXTipoCliente
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Sucursales))
-            .Where(New TField("C", "Tipo_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.TiposDeCliente))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("C", "Tipo_Id"), OperadoresFiltros.En, New TConjunto(_Param.TiposDeCliente))
             ' Invoice dates are compared as AMD-formatted text, so Fecha_Inicio and Fecha_Fin
             ' must use the same format. Both bounds are inclusive.
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AMD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.AMD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
         _Union = Nothing

@@ -53,15 +53,15 @@ Public Class TRepFact_VentasXVendedor
                 .From(New TFrom("Vendedor", "V", True))
                 .From(New TFrom(pTabla, "E", True))
                 .Where(New TField("V", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.In, New TConjunto(_Param.Vendedores))
+                .Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
                 .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TField("V", "Emp_id"))
-                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
                 .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
                 ' Rows with TipoDoc_id 0 are left out.
                 .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Diferente, New TValue(0))
                 .Where(New TField("E", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
                 .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
-                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The end date is moved one day forward so that rows stamped during the last
                 ' selected day still pass the upper bound.
                 .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
@@ -111,7 +111,7 @@ Public Class TRepFact_VentasXVendedor
             .Selected(New TSum(New TField("Q2", "Factura_Total", ""), "Factura_Total"))
             .Selected(New TSum(New TField("Q2", "Documentos", ""), "Factura_Total"))
             .From(New TFrom(Generar_Query_Base("Ticket_Encabezado", "ABIERTAS"), "Q2"))
-            .OrdenBy("", "Suc_Nombre", TipoOrden.Asc)
+            .OrdenBy("", "Suc_Nombre", TipoOrden.Ascendente)
         End With
 
         ' Closed invoices are added first, then open tickets.

@@ -16,7 +16,7 @@ Public Class TRepFact_VentasXVendedorClienteFact
 
         ' Detail lines match their header on the full five-part key. Dropping any part would pair
         ' lines with other invoices.
-        Dim jDet As New TJoin(TTipoJoin.Normal, "Factura_Detalle", "D", True)
+        Dim jDet As New TJoin(TTipoJoin.Inner, "Factura_Detalle", "D", True)
         With jDet
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Igual, New TField("D", "TipoDoc_id"))
@@ -25,7 +25,7 @@ Public Class TRepFact_VentasXVendedorClienteFact
             .Where(New TField("E", "Factura_Id"), OperadoresFiltros.Igual, New TField("D", "Factura_Id"))
         End With
 
-        Dim jSuc As New TJoin(TTipoJoin.Normal, "Sucursal", "S", True)
+        Dim jSuc As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
         With jSuc
             ' Branch and salesperson are joined on Emp_Id as well as their own id, so an id only
             ' matches rows of the same company.
@@ -33,7 +33,7 @@ Public Class TRepFact_VentasXVendedorClienteFact
             .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
         End With
 
-        Dim jVen As New TJoin(TTipoJoin.Normal, "Vendedor", "V", True)
+        Dim jVen As New TJoin(TTipoJoin.Inner, "Vendedor", "V", True)
         With jVen
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("V", "Emp_Id"))
             .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("V", "Vendedor_Id"))
@@ -41,8 +41,8 @@ Public Class TRepFact_VentasXVendedorClienteFact
 
         ' Builds the displayed invoice number as branch-till-invoice. For example, branch 2, till
         ' 1, invoice 345 gives "2-1-345".
-        Dim Cncat As New TConcat(New TCast(New TField("E", "Suc_Id"), TypeField.Cadena), New TCast(New TField("E", "Caja_Id"), TypeField.Cadena), "-")
-        Dim Cncat1 As New TConcat(Cncat, New TCast(New TField("E", "Factura_Id"), TypeField.Cadena), "Factura", "-")
+        Dim Cncat As New TConcat(New TCast(New TField("E", "Suc_Id"), TypeField.Varchar), New TCast(New TField("E", "Caja_Id"), TypeField.Varchar), "-")
+        Dim Cncat1 As New TConcat(Cncat, New TCast(New TField("E", "Factura_Id"), TypeField.Varchar), "Factura", "-")
 
         With _Query
 
@@ -63,10 +63,10 @@ Public Class TRepFact_VentasXVendedorClienteFact
             .Selected(New TField("D", "Detalle_Cantidad"))
             ' Gross, tax and discount are per-unit amounts times quantity, so 3 units at 10.00
             ' give a Venta_Bruta of 30.00.
-            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicar, New TField("D", "Detalle_Precio_Unitario"), "Venta_Bruta"))
-            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicar, New TField("D", "Detalle_Impuesto_Monto"), "Impuesto"))
-            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicar, New TField("D", "Detalle_Descuento_Monto"), "Descuento"))
-            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicar, New TField("D", "Detalle_Total"), "Venta_Neta"))
+            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TField("D", "Detalle_Precio_Unitario"), "Venta_Bruta"))
+            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TField("D", "Detalle_Impuesto_Monto"), "Impuesto"))
+            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TField("D", "Detalle_Descuento_Monto"), "Descuento"))
+            .Selected(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TField("D", "Detalle_Total"), "Venta_Neta"))
 
             .From(New TFrom("Factura_Encabezado", "E", True))
             .From(jDet)
@@ -78,13 +78,13 @@ Public Class TRepFact_VentasXVendedorClienteFact
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             ' Only document types in this set are reported.
-            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.In, New TConjunto("1,4,3,5"))
+            .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto("1,4,3,5"))
 
-            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("E", "Suc_ID"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.In, New TConjunto(_Param.Vendedores))
+            .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
 
-            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The upper bound is the day after Fecha_Fin, so an invoice timed late on the last
             ' day, such as 23:59, still falls inside the range.
             .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
@@ -97,8 +97,8 @@ Public Class TRepFact_VentasXVendedorClienteFact
 
             ' Client and article filters are added only when a subset was chosen, so "all" needs
             ' no list.
-            If Not _Param.TodosClientes Then .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.In, New TConjunto(_Param.Clientes))
-            If Not _Param.TodosArticulos Then .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+            If Not _Param.TodosClientes Then .Where(New TField("E", "Cliente_Id"), OperadoresFiltros.En, New TConjunto(_Param.Clientes))
+            If Not _Param.TodosArticulos Then .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
         End With
 

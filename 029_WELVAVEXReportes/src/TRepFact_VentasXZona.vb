@@ -21,19 +21,19 @@ Public Class TRepFact_VentasXZona
         Me._Store_Procedure.SpName = "Rep_Fact_Ventas_x_Zona"
         ' Parameters are positional and must follow the procedure's declared order: company,
         ' zones, articles, start date, end date.
-        Me._Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.IN_VALUE)
-        Me._Store_Procedure.Param(New TConjuntoString(_Param.Zonas), TTipoParamSP.IN_VALUE)
+        Me._Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        Me._Store_Procedure.Param(New TConjuntoString(_Param.Zonas), TTipoParamSP.Input)
 
         If _Param.TodosArticulos Then
             ' A single space stands for all articles in place of a list.
-            Me._Store_Procedure.Param(New TValue(" "), TTipoParamSP.IN_VALUE)
+            Me._Store_Procedure.Param(New TValue(" "), TTipoParamSP.Input)
         Else
             ' Single quotes are doubled before the codes are placed inside the quoted list.
-            Me._Store_Procedure.Param(New TConjuntoString(_Param.Articulos.Replace("'", "''")), TTipoParamSP.IN_VALUE)
+            Me._Store_Procedure.Param(New TConjuntoString(_Param.Articulos.Replace("'", "''")), TTipoParamSP.Input)
         End If
 
-        Me._Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.IN_VALUE)
-        Me._Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.IN_VALUE)
+        Me._Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        Me._Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
     End Sub
 
     Protected Overrides Sub LlenarDataSet(ByVal Dt As System.Data.DataTable)

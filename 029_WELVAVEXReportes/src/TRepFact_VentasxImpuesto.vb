@@ -41,22 +41,22 @@ Public Class TRepFact_VentasxImpuesto
             .Selected(New TSum(New TField("Estadistica_Precio"), "Venta_Bruta"))
 
             .Selected(New TSum(New TField("Estadistica_Descuento"), "Venta_Descuento"))
-            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), "Venta_Neta"))
+            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), "Venta_Neta"))
             .Selected(New TSum(New TField("Estadistica_Impuesto"), "Venta_Impuesto"))
 
             ' Total is net plus tax. For example, price 100, discount 10 and tax 21 give net 90
             ' and total 111.
-            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), OperacionExp.OpSuma, New TField("Estadistica_Impuesto")), "Venta_Total"))
+            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), OperacionExp.Suma, New TField("Estadistica_Impuesto")), "Venta_Total"))
 
             .From(New TFrom("Estadistica_Vta_Dia_Impuesto", True))
             ' Every query in the union must use these same five filters, or the subtotals stop
             ' matching the detail rows.
-            .Where(New TField("Emp_id"), OperadoresFiltros.oprIgual, New TValue(_Param.Empresa))
-            .Where(New TField("Suc_Id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Sucursales))
+            .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The date range includes both Fecha_Inicio and Fecha_Fin.
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMenorIgual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("Impuesto_id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Impuestos))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Impuesto_id"), OperadoresFiltros.En, New TConjunto(_Param.Impuestos))
         End With
 
         ' Branch subtotal over all selected taxes. Impuesto_id is fixed at 0, so these rows land
@@ -76,17 +76,17 @@ Public Class TRepFact_VentasxImpuesto
             .Selected(New TSum(New TField("Estadistica_Precio"), "Venta_Bruta"))
 
             .Selected(New TSum(New TField("Estadistica_Descuento"), "Venta_Descuento"))
-            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), "Venta_Neta"))
+            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), "Venta_Neta"))
             .Selected(New TSum(New TField("Estadistica_Impuesto"), "Venta_Impuesto"))
 
-            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), OperacionExp.OpSuma, New TField("Estadistica_Impuesto")), "Venta_Total"))
+            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), OperacionExp.Suma, New TField("Estadistica_Impuesto")), "Venta_Total"))
 
             .From(New TFrom("Estadistica_Vta_Dia_Impuesto", True))
-            .Where(New TField("Emp_id"), OperadoresFiltros.oprIgual, New TValue(_Param.Empresa))
-            .Where(New TField("Suc_Id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMenorIgual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("Impuesto_id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Impuestos))
+            .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Impuesto_id"), OperadoresFiltros.En, New TConjunto(_Param.Impuestos))
         End With
 
         ' Joins each statistics row to its branch to get the branch's chain, then sums per chain
@@ -106,21 +106,21 @@ Public Class TRepFact_VentasxImpuesto
             .Selected(New TSum(New TField("Estadistica_Precio"), "Venta_Bruta"))
 
             .Selected(New TSum(New TField("Estadistica_Descuento"), "Venta_Descuento"))
-            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), "Venta_Neta"))
+            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), "Venta_Neta"))
             .Selected(New TSum(New TField("Estadistica_Impuesto"), "Venta_Impuesto"))
 
-            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), OperacionExp.OpSuma, New TField("Estadistica_Impuesto")), "Venta_Total"))
+            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), OperacionExp.Suma, New TField("Estadistica_Impuesto")), "Venta_Total"))
 
             .From(New TFrom("Estadistica_Vta_Dia_Impuesto", "A", True))
             .From(New TFrom("Sucursal", "B", True))
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.oprIgual, New TField("B", "Emp_id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.oprIgual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.oprIgual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Fecha_Id"), OperadoresFiltros.oprMayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Fecha_Id"), OperadoresFiltros.oprMenorIgual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("A", "Impuesto_id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Impuestos))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Impuesto_id"), OperadoresFiltros.En, New TConjunto(_Param.Impuestos))
         End With
 
         ' Per-tax totals over all selected branches.
@@ -139,17 +139,17 @@ Public Class TRepFact_VentasxImpuesto
             .Selected(New TSum(New TField("Estadistica_Precio"), "Venta_Bruta"))
 
             .Selected(New TSum(New TField("Estadistica_Descuento"), "Venta_Descuento"))
-            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), "Venta_Neta"))
+            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), "Venta_Neta"))
             .Selected(New TSum(New TField("Estadistica_Impuesto"), "Venta_Impuesto"))
 
-            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), OperacionExp.OpSuma, New TField("Estadistica_Impuesto")), "Venta_Total"))
+            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), OperacionExp.Suma, New TField("Estadistica_Impuesto")), "Venta_Total"))
 
             .From(New TFrom("Estadistica_Vta_Dia_Impuesto", True))
-            .Where(New TField("Emp_id"), OperadoresFiltros.oprIgual, New TValue(_Param.Empresa))
-            .Where(New TField("Suc_Id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMenorIgual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("Impuesto_id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Impuestos))
+            .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Impuesto_id"), OperadoresFiltros.En, New TConjunto(_Param.Impuestos))
         End With
 
 
@@ -170,17 +170,17 @@ Public Class TRepFact_VentasxImpuesto
             .Selected(New TSum(New TField("Estadistica_Precio"), "Venta_Bruta"))
 
             .Selected(New TSum(New TField("Estadistica_Descuento"), "Venta_Descuento"))
-            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), "Venta_Neta"))
+            .Selected(New TSum(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), "Venta_Neta"))
             .Selected(New TSum(New TField("Estadistica_Impuesto"), "Venta_Impuesto"))
 
-            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.OpResta, New TField("Estadistica_Descuento")), OperacionExp.OpSuma, New TField("Estadistica_Impuesto")), "Venta_Total"))
+            .Selected(New TSum(New TExpOperation(New TExpOperation(New TField("Estadistica_Precio"), OperacionExp.Resta, New TField("Estadistica_Descuento")), OperacionExp.Suma, New TField("Estadistica_Impuesto")), "Venta_Total"))
 
             .From(New TFrom("Estadistica_Vta_Dia_Impuesto", True))
-            .Where(New TField("Emp_id"), OperadoresFiltros.oprIgual, New TValue(_Param.Empresa))
-            .Where(New TField("Suc_Id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("Fecha_Id"), OperadoresFiltros.oprMenorIgual, New TValue(_Param.Fecha_Fin))
-            .Where(New TField("Impuesto_id"), OperadoresFiltros.oprIn, New TConjunto(_Param.Impuestos))
+            .Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("Fecha_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("Impuesto_id"), OperadoresFiltros.En, New TConjunto(_Param.Impuestos))
         End With
 
 
@@ -198,30 +198,30 @@ Public Class TRepFact_VentasxImpuesto
         ' The subtotal rows carry Suc_Id 0, so this inner join keeps them only if Sucursal has a
         ' row with Suc_Id 0 for the company. The same applies to Impuesto_Id 0 in join3 and
         ' Cadena_Id 0 in join4.
-        Dim join1 As New TJoin(TTipoJoin.InnerJoin, "Sucursal", "B", True)
+        Dim join1 As New TJoin(TTipoJoin.Inner, "Sucursal", "B", True)
         With join1
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.oprIgual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.oprIgual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
         End With
 
         ' Joins through B.Cadena_Id to get the chain of the row's branch for the first column.
         ' join4 instead uses A.Cadena_Id, which only the chain subtotals fill.
-        Dim join2 As New TJoin(TTipoJoin.InnerJoin, "Cadena", "C", True)
+        Dim join2 As New TJoin(TTipoJoin.Inner, "Cadena", "C", True)
         With join2
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.oprIgual, New TField("C", "Emp_Id"))
-            .Where(New TField("B", "Cadena_Id"), OperadoresFiltros.oprIgual, New TField("C", "Cadena_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("C", "Cadena_Id"))
         End With
 
-        Dim join3 As New TJoin(TTipoJoin.InnerJoin, "Impuesto", "D", True)
+        Dim join3 As New TJoin(TTipoJoin.Inner, "Impuesto", "D", True)
         With join3
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.oprIgual, New TField("D", "Emp_Id"))
-            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.oprIgual, New TField("D", "Impuesto_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("D", "Impuesto_Id"))
         End With
 
-        Dim join4 As New TJoin(TTipoJoin.InnerJoin, "Cadena", "E", True)
+        Dim join4 As New TJoin(TTipoJoin.Inner, "Cadena", "E", True)
         With join4
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.oprIgual, New TField("E", "Emp_Id"))
-            .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.oprIgual, New TField("E", "Cadena_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("E", "Cadena_Id"))
         End With
 
         With _Query

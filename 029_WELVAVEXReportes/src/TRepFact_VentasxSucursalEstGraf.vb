@@ -39,20 +39,20 @@ Public Class TRepFact_VentasxSucursalEstGraf
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E", True))
 
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Ig, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both bounds are inclusive, and formatting Fecha_Id as YYYYMMDD compares whole days,
             ' ignoring any time part.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_Ig, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_Ig, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' These two conditions tie each statistics row to its own branch; without them every
             ' row would pair with every selected branch.
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Ig, New TField("S", "Emp_Id"))
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Ig, New TField("S", "Suc_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
 
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.ASC)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
         End With
     End Sub
 

@@ -31,11 +31,11 @@ Public Class TRepFact_VentasxSucursalEstGrafDolar
         Dim Gasto_ByTipoCambio As TExpOperation = Nothing
         Dim VCase_Gastos As TCase
 
-        Precio_Gravado_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Precio_Gravado"), OperacionExp.Multiplicacion, New TField("E", "Estadistica_Tipo_Cambio"))
-        Precio_Exento_BY_TipoCambio = New TExpOperation(New TField("E", "Estadistica_Precio_Exento"), OperacionExp.Multiplicacion, New TField("E", "Estadistica_Tipo_Cambio"))
-        Descuento_ByTipocamnio = New TExpOperation(New TField("E", "Estadistica_Descuento"), OperacionExp.Multiplicacion, New TField("E", "Estadistica_Tipo_Cambio"))
-        Impuesto_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Impuesto"), OperacionExp.Multiplicacion, New TField("E", "Estadistica_Tipo_Cambio"))
-        Gasto_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Gasto"), OperacionExp.Multiplicacion, New TField("E", "Estadistica_Tipo_Cambio"))
+        Precio_Gravado_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Precio_Gravado"), OperacionExp.Mult, New TField("E", "Estadistica_Tipo_Cambio"))
+        Precio_Exento_BY_TipoCambio = New TExpOperation(New TField("E", "Estadistica_Precio_Exento"), OperacionExp.Mult, New TField("E", "Estadistica_Tipo_Cambio"))
+        Descuento_ByTipocamnio = New TExpOperation(New TField("E", "Estadistica_Descuento"), OperacionExp.Mult, New TField("E", "Estadistica_Tipo_Cambio"))
+        Impuesto_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Impuesto"), OperacionExp.Mult, New TField("E", "Estadistica_Tipo_Cambio"))
+        Gasto_ByTipoCambio = New TExpOperation(New TField("E", "Estadistica_Gasto"), OperacionExp.Mult, New TField("E", "Estadistica_Tipo_Cambio"))
 
         ' CASE on the row's exchange rate: a rate of 0 gives 0, any other rate gives the amount
         ' times that rate, e.g. gravado 100 at rate 2 gives 200.
@@ -81,11 +81,11 @@ Public Class TRepFact_VentasxSucursalEstGrafDolar
             .From(New TFrom("Sucursal", "S"))
             .From(New TFrom("Estadistica_Vta_Dia_Sucursal", "E"))
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Fecha_Id is compared as a year-month-day string, so the bounds must use the same
             ' format; both are inclusive.
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.AAAAMMDD), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Mayoroigual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.YYYYMMdd), OperadoresFiltros.Menoroigual, New TValue(_Param.Fecha_Fin))
             ' The From list has no join condition; these two equalities tie each statistic row to
             ' its branch, and without them every branch pairs with every row.
             .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))

@@ -49,11 +49,11 @@ Public Class TRepFact_VentasxTicketsConDesc
 
             Dim Exp1 As New TExpOperation(New TField("F", "Factura_Exento_Bruto"), OperacionExp.Suma, New TField("F", "Factura_Gravado_Bruto"))
             Dim Exp2 As New TExpOperation(New TField("F", "Factura_Impuesto"), OperacionExp.Suma, Exp1)
-            Dim Exp3 As New TExpOperation(New TField("F", "Factura_Descuento"), OperacionExp.Multiplicacion, New TValue(100))
+            Dim Exp3 As New TExpOperation(New TField("F", "Factura_Descuento"), OperacionExp.Mult, New TValue(100))
             Dim Exp4 As New TExpOperation(New TField("F", "Factura_Exento_Bruto"), OperacionExp.Suma, New TField("F", "Factura_Gravado_Bruto"))
             ' Discount as a percentage of gross sales (exempt plus taxed). Example: a discount of
             ' 15 on 100 exempt and 50 taxed gives 1500 / 150 = 10.
-            Dim Exp5 As New TExpOperation(Exp3, OperacionExp.Division, Exp4, "Porcentaje")
+            Dim Exp5 As New TExpOperation(Exp3, OperacionExp.Div, Exp4, "Porcentaje")
             Dim Exp6 As New TExpOperation(Exp2, OperacionExp.Suma, New TField("F", "Factura_Gasto"), "Ventas_Gastos")
             Dim Exp7 As New TExpOperation(Exp6, OperacionExp.Suma, New TField("F", "Factura_Servicios"), "Ventas_Servicios")
             ' Net sales are tax + exempt + taxed + expenses + services - discount. Example: 100 +
@@ -87,15 +87,15 @@ Public Class TRepFact_VentasxTicketsConDesc
             .From(New TFrom("Factura_Detalle_Descuento", "D", True))
 
             .Where(New TField("S", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("F", "Emp_id"), OperadoresFiltros.Igual, New TField("S", "Emp_id"))
             ' Only document types 1, 4 and 2 are reported.
-            .Where(New TField("F", "TipoDoc_id"), OperadoresFiltros.In, New TConjunto(1 & "," & 4 & "," & 2))
+            .Where(New TField("F", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(1 & "," & 4 & "," & 2))
             .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             ' The date is compared as text in the inverted format. Fecha_Inicio and Fecha_Fin must
             ' be in that same format for the comparison to follow date order.
-            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.FechaInvertida), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.FechaInvertida), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("F", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' The discount detail joins on the full five-column invoice key. Dropping any column
             ' would match discounts from other invoices.
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
@@ -104,9 +104,9 @@ Public Class TRepFact_VentasxTicketsConDesc
             .Where(New TField("D", "Caja_Id"), OperadoresFiltros.Igual, New TField("F", "Caja_Id"))
             .Where(New TField("D", "Factura_Id"), OperadoresFiltros.Igual, New TField("F", "Factura_Id"))
 
-            .Where(New TField("D", "Descuento_Id"), OperadoresFiltros.In, New TConjunto(_Param.Descuentos))
+            .Where(New TField("D", "Descuento_Id"), OperadoresFiltros.En, New TConjunto(_Param.Descuentos))
 
-            .OrdenBy("S", "Suc_Nombre", TipoOrden.Asc)
+            .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
 
         End With
     End Sub

@@ -49,25 +49,25 @@ Public Class TRepGuias_Estado
             .From(New TFrom("Sucursal", "S", True))
             .From(New TFrom("Camion", "CA", True))
             .From(New TFrom("Chofer", "CH", True))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("R", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("CA", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("CH", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Camion_Id"), OperadoresFiltros._Igual, New TField("CA", "Camion_Id"))
-            .Where(New TField("A", "Chofer_Id"), OperadoresFiltros._Igual, New TField("CH", "Chofer_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("R", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("CA", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("CH", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Camion_Id"), OperadoresFiltros.Igual, New TField("CA", "Camion_Id"))
+            .Where(New TField("A", "Chofer_Id"), OperadoresFiltros.Igual, New TField("CH", "Chofer_Id"))
             ' Compared against the stored code, so _Param.Estado must hold a code such as LI,
             ' not its label.
-            .Where(New TField("A", "Guia_Estado"), OperadoresFiltros._Igual, New TValue(_Param.Estado))
-            .Where(New TField("B", "Usuario_Id"), OperadoresFiltros._Igual, New TField("A", "Guia_Usuario_Crea"))
-            .Where(New TField("R", "Ruta_Id"), OperadoresFiltros._Igual, New TField("A", "Ruta_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Guia_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
+            .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Guia_Usuario_Crea"))
+            .Where(New TField("R", "Ruta_Id"), OperadoresFiltros.Igual, New TField("A", "Ruta_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Separator-free string comparison, inclusive at both ends. The bounds must use
             ' the same format.
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Mayoroigual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.SinSeparador), OperadoresFiltros._Menoroigual, New TValue(_Param.Fecha_Fin))
-            .OrdenBy("A", "Guia_Id", TipoOrden._Ascendente)
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Guia_Fec_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .OrdenBy("A", "Guia_Id", TipoOrden.Ascendente)
         End With
     End Sub
 

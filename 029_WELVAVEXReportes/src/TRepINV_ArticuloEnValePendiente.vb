@@ -36,10 +36,10 @@ Public Class TRepINV_ArticuloEnValePendiente
 
       ' Only the requested company and the listed branches are included.
       .Where(New TField("A", "Emp_id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
-      .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+      .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-      .OrdenBy("A", "Emp_Id", TipoOrden.asc)
-      .OrdenBy("B", "Suc_Id", TipoOrden.asc)
+      .OrdenBy("A", "Emp_Id", TipoOrden.Ascendente)
+      .OrdenBy("B", "Suc_Id", TipoOrden.Ascendente)
     End With
   End Sub
 

@@ -56,10 +56,10 @@ Public Class TRepInv_Movimientos
             .Selected(New TField("AP", "Usuario_Id", "Usuario_Id"))
             .From(New TFrom("Ajuste_Produccion_Encabezado", "AP", True))
             .Where(New TField("AP", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("AP", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("AP", "Bodega_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Bodegas))
-            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
-            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
+            .Where(New TField("AP", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AP", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
+            .Where(New TDateTOString(New TField("AP", "Ajuste_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
         End With
 
         With Sql2
@@ -78,18 +78,18 @@ Public Class TRepInv_Movimientos
             .From(New TFrom("Mov_Inventario_Encabezado", "M", True))
             .From(New TFrom("Tipo_Mov_Inventario", "T", True))
             .Where(New TField("M", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("M", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("M", "Bodega_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Bodegas))
-            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
-            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
+            .Where(New TField("M", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("M", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.ToString("yyyyMMdd")))
+            .Where(New TDateTOString(New TField("M", "Mov_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin.ToString("yyyyMMdd") & " 23:59:59.999"))
 
             ' Movement types are matched by company and type id together.
             .Where(New TField("T", "Emp_Id"), OperadoresFiltros.IGUAL, New TField("M", "Emp_Id"))
             .Where(New TField("T", "Tipo_Id"), OperadoresFiltros.IGUAL, New TField("M", "Tipo_Id"))
             ' The sort names the shared output aliases with no table prefix, so it can act on the
             ' merged rows.
-            .OrdenBy("", "Fecha", TipoOrden.ASC)
-            .OrdenBy("", "Tipo", TipoOrden.ASC)
+            .OrdenBy("", "Fecha", TipoOrden.Ascendente)
+            .OrdenBy("", "Tipo", TipoOrden.Ascendente)
         End With
 
         With _Union

@@ -37,15 +37,15 @@ Public Class TRepInv_ArticulosAlmacenFiscal_x_Art
             ' Both bounds compare the fiscal date as YYYYMMDD text, so Fecha_Inicio and Fecha_Fin
             ' must use that form. Zero-padded year-month-day text sorts in calendar order, and
             ' both ends are inclusive.
-            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
 
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             .Where(New TField("B", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
             ' Without this filter every item on the matching orders is listed.
-            If Not _Param.TodosArticulos Then .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Articulos))
+            If Not _Param.TodosArticulos Then .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))

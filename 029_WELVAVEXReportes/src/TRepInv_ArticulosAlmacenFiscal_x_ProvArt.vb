@@ -36,18 +36,18 @@ Public Class TRepInv_ArticulosAlmacenFiscal_x_ProvArt
             .Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AF"))
             ' Unlike the item filter, this one has no "all" switch, so Proveedores is applied on
             ' every run.
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Proveedores))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
             ' The fiscal date is compared as YYYYMMDD text, so both bounds must use that form.
             ' Zero-padded text sorts in calendar order, and both ends are inclusive.
-            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ' Detail lines are matched on company, branch and order number together, not on
             ' Orden_Id alone.
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             .Where(New TField("B", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
-            If Not _Param.TodosArticulos Then .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Articulos))
+            If Not _Param.TodosArticulos Then .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))

@@ -44,8 +44,8 @@ Public Class TRepInv_ArticulosComprometidos : Inherits TReporteBase
       'Criterios que deben cumplir los registros
       '******************************************
       .Where(New TField("S","Emp_Id"),OperadoresFiltros.Igual,New TValue(_Param.Empresa))
-      .Where(New TField("S","Suc_Id"),OperadoresFiltros.In,New TValue(_Param.Sucursal))
-      .Where(New TField("B","Bodega_Id"),OperadoresFiltros.In,New TValue(_Param.Bodega))
+      .Where(New TField("S","Suc_Id"),OperadoresFiltros.En,New TValue(_Param.Sucursal))
+      .Where(New TField("B","Bodega_Id"),OperadoresFiltros.En,New TValue(_Param.Bodega))
       .Where(New TField("B","Emp_ID"),OperadoresFiltros.Igual,New TField("S","Emp_ID"))
       .Where(New TField("B","Suc_ID"),OperadoresFiltros.Igual,New TField("S","Suc_ID"))
       .Where(New TField("AXB","Emp_ID"),OperadoresFiltros.Igual,New TField("B","Emp_ID"))
@@ -54,7 +54,7 @@ Public Class TRepInv_ArticulosComprometidos : Inherits TReporteBase
       ' When all items are chosen, no item filter is added and every item with a stock row in the
       ' warehouse is included.
       If(_Param.TodosArticulos = False)Then
-        .Where(New TField("A","Articulo_Id"),OperadoresFiltros.In ,New TConjunto(_Param.Articulos))
+        .Where(New TField("A","Articulo_Id"),OperadoresFiltros.En ,New TConjunto(_Param.Articulos))
       End If
       .Where(New TField("A","Emp_Id"),OperadoresFiltros.Igual,New TField("AXB","Emp_Id"))
       .Where(New TField("A","Articulo_Id"),OperadoresFiltros.Igual,New TField("AXB","Articulo_Id"))
@@ -62,8 +62,8 @@ Public Class TRepInv_ArticulosComprometidos : Inherits TReporteBase
       .Where(New TField("E","Mov_Estado"),OperadoresFiltros.Igual,New TValue("GU"))
       ' The date is compared as text, so Fecha_Inicio and Fecha_Fin must be in the same text
       ' format, or the range will not match as dates; both ends are included.
-      .Where(New TDateTOString(New TField("E","Mov_Fecha"),FormatoFechas.FormatoTexto),OperadoresFiltros.MayorIgual,New TValue(_Param.Fecha_Inicio))
-      .Where(New TDateTOString(New TField("E","Mov_Fecha"),FormatoFechas.FormatoTexto),OperadoresFiltros.MenorIgual,New TValue(_Param.Fecha_Fin))
+      .Where(New TDateTOString(New TField("E","Mov_Fecha"),FormatoFechas.YYYYMMdd),OperadoresFiltros.MayorOIgual,New TValue(_Param.Fecha_Inicio))
+      .Where(New TDateTOString(New TField("E","Mov_Fecha"),FormatoFechas.YYYYMMdd),OperadoresFiltros.MenorOIgual,New TValue(_Param.Fecha_Fin))
       .Where(New TField("E","Emp_Id"),OperadoresFiltros.Igual,New TField("D","Emp_Id"))
       .Where(New TField("E","Suc_Id"),OperadoresFiltros.Igual,New TField("D","Suc_Id"))
       .Where(New TField("E","Bodega_Id"),OperadoresFiltros.Igual,New TField("D","Bodega_Id"))

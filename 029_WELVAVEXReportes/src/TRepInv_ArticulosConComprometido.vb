@@ -24,7 +24,7 @@ Public Class TRepInv_ArticulosConComprometido
 
         ' No column of B is selected. This join only decides which orders appear, and only
         ' the first dispatch header of each order is matched.
-        Q_Inv_Despacho_Encabezado = New TJoin(TTipoJoin.Join_Default, "Inv_Despacho_Encabezado", "B", True)
+        Q_Inv_Despacho_Encabezado = New TJoin(TTipoJoin.Inner, "Inv_Despacho_Encabezado", "B", True)
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TField("B", "Cedi_Id"))
         Q_Inv_Despacho_Encabezado.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -32,7 +32,7 @@ Public Class TRepInv_ArticulosConComprometido
         Q_Inv_Despacho_Encabezado.Where(New TField("B", "SubPedido_Id"), OperadoresFiltros.Igual, New TField("", "(select min(D.SubPedido_Id) from Inv_Despacho_Encabezado D where D.Emp_Id = B.Emp_Id and D.Cedi_Id = B.Cedi_Id and D.Suc_Id = B.Suc_Id and D.Pedido_Id = B.Pedido_Id)"))
 
         Dim Q_Pedido_Detalle As TJoin
-        Q_Pedido_Detalle = New TJoin(TTipoJoin.Join_Left, "Pedido_Detalle", "C", True)
+        Q_Pedido_Detalle = New TJoin(TTipoJoin.Left, "Pedido_Detalle", "C", True)
         Q_Pedido_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
         Q_Pedido_Detalle.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         Q_Pedido_Detalle.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("C", "Pedido_Id"))
@@ -56,12 +56,12 @@ Public Class TRepInv_ArticulosConComprometido
             .From(Q_Inv_Despacho_Encabezado)
             .From(Q_Pedido_Detalle)
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Bodegas))
+            .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             ' An empty item list means no item filter, so every item is reported.
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             .Where(New TField("C", "Detalle_Comprometido"), OperadoresFiltros.Igual, New TValue(1))
@@ -69,14 +69,14 @@ Public Class TRepInv_ArticulosConComprometido
         End With
 
         Dim Q_Inv_Despacho_Encabezado2 As TJoin
-        Q_Inv_Despacho_Encabezado2 = New TJoin(TTipoJoin.Join_Left, "Inv_Despacho_Encabezado", "B", True)
+        Q_Inv_Despacho_Encabezado2 = New TJoin(TTipoJoin.Left, "Inv_Despacho_Encabezado", "B", True)
         Q_Inv_Despacho_Encabezado2.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         Q_Inv_Despacho_Encabezado2.Where(New TField("A", "Cedi_Id"), OperadoresFiltros.Igual, New TField("B", "Cedi_Id"))
         Q_Inv_Despacho_Encabezado2.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
         Q_Inv_Despacho_Encabezado2.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
 
         Dim Q_Inv_Despacho_Detalle As TJoin
-        Q_Inv_Despacho_Detalle = New TJoin(TTipoJoin.Join_Left, "Inv_Despacho_Detalle", "C", True)
+        Q_Inv_Despacho_Detalle = New TJoin(TTipoJoin.Left, "Inv_Despacho_Detalle", "C", True)
         Q_Inv_Despacho_Detalle.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
         Q_Inv_Despacho_Detalle.Where(New TField("B", "Cedi_Id"), OperadoresFiltros.Igual, New TField("C", "Cedi_Id"))
         Q_Inv_Despacho_Detalle.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
@@ -102,17 +102,17 @@ Public Class TRepInv_ArticulosConComprometido
             .From(Q_Inv_Despacho_Encabezado2)
             .From(Q_Inv_Despacho_Detalle)
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Bodegas))
+            .Where(New TField("A", "Cedi_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Bodega_Cedi"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' Q1 takes orders in state AP and this query takes orders in state PR. An order is
             ' counted by only one of them, from order detail or from dispatch detail depending
             ' on its state.
             .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("PR"))
-            .Where(New TField("B", "Desp_Estado"), OperadoresFiltros.EstaEn, New TConjunto("'PR','CO','PK','AU'"))
+            .Where(New TField("B", "Desp_Estado"), OperadoresFiltros.En, New TConjunto("'PR','CO','PK','AU'"))
             ' Dispatches already invoiced no longer count as committed stock.
             .Where(New TField("B", "Desp_Facturado"), OperadoresFiltros.Igual, New TValue(0))
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("C", "Detalle_Comprometido"), OperadoresFiltros.Igual, New TValue(1))
             .Where(New TField("C", "Detalle_Cantidad_Pedida"), OperadoresFiltros.Mayor, New TValue(0))
@@ -124,7 +124,7 @@ Public Class TRepInv_ArticulosConComprometido
         If lComprometer_Existencia_Express_Preventa = True Then
 
 
-            Q_PV_Preventa_Detalle = New TJoin(TTipoJoin.Join_Left, "PV_Preventa_Detalle", "B", True)
+            Q_PV_Preventa_Detalle = New TJoin(TTipoJoin.Left, "PV_Preventa_Detalle", "B", True)
             Q_PV_Preventa_Detalle.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Q_PV_Preventa_Detalle.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
             Q_PV_Preventa_Detalle.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -143,25 +143,25 @@ Public Class TRepInv_ArticulosConComprometido
                 .From(New TFrom("PV_Preventa_Encabezado", "A", True))
                 .From(Q_PV_Preventa_Detalle)
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Sucursales))
-                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Bodegas))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
                 .Where(New TField("A", "Preventa_Tipo"), OperadoresFiltros.Igual, New TValue(0)) 'preventa = 0 ,los expres son tipo=1
-                .Where(New TField("A", "Estado"), OperadoresFiltros.EstaEn, New TConjunto("0,1"))
+                .Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("0,1"))
                 If _Param.Articulos <> "" Then
-                    .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Articulos))
+                    .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
                 .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
             End With
 
 
-            Q_Exp_SubOrden_Detalle_Par = New TJoin(TTipoJoin.Join_Left, "Exp_SubOrden_Detalle_Par", "B", True)
+            Q_Exp_SubOrden_Detalle_Par = New TJoin(TTipoJoin.Left, "Exp_SubOrden_Detalle_Par", "B", True)
             Q_Exp_SubOrden_Detalle_Par.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Q_Exp_SubOrden_Detalle_Par.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("B", "CC_Id"))
             Q_Exp_SubOrden_Detalle_Par.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("B", "Orden_Id"))
 
             ' An express order has no warehouse of its own. Its warehouse is the branch's
             ' Bodega_Facturacion parameter, looked up through the sub-order line's branch.
-            Q_Parametro_Sucursal_Par = New TJoin(TTipoJoin.Join_Default, "Parametro_Sucursal", "E", True)
+            Q_Parametro_Sucursal_Par = New TJoin(TTipoJoin.Inner, "Parametro_Sucursal", "E", True)
             Q_Parametro_Sucursal_Par.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             Q_Parametro_Sucursal_Par.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
 
@@ -180,10 +180,10 @@ Public Class TRepInv_ArticulosConComprometido
                 .From(Q_Exp_SubOrden_Detalle_Par)
                 .From(Q_Parametro_Sucursal_Par)
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Estatus_id"), OperadoresFiltros.EstaEn, New TConjunto("'O','D'"))
-                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Sucursales))
+                .Where(New TField("A", "Estatus_id"), OperadoresFiltros.En, New TConjunto("'O','D'"))
+                .Where(New TField("B", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
                 If _Param.Articulos <> "" Then
-                    .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Articulos))
+                    .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
 
                 ' Without this name filter, every parameter row of the branch would join and
@@ -191,7 +191,7 @@ Public Class TRepInv_ArticulosConComprometido
                 .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_Facturacion"))
                 ' The warehouse filter applies to the parameter value, so the value must hold
                 ' a warehouse id from the same set as the other branches.
-                .Where(New TField("E", "Parametro_Valor"), OperadoresFiltros.EstaEn, New TConjunto(_Param.Bodegas))
+                .Where(New TField("E", "Parametro_Valor"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
                 .Where(New TField("B", "Detalle_Facturar"), OperadoresFiltros.Mayor, New TValue(0))
             End With
 
@@ -212,24 +212,24 @@ Public Class TRepInv_ArticulosConComprometido
             _Union.AddSql(Q4)
         End If
 
-        Dim Q_Articulo As New TJoin(TTipoJoin.Join_Left, "Articulo", "B", True)
+        Dim Q_Articulo As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
         Q_Articulo.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         Q_Articulo.Where(New TField("TMP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
-        Dim Q_Sucursal As New TJoin(TTipoJoin.Join_Left, "Sucursal", "S", True)
+        Dim Q_Sucursal As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
         Q_Sucursal.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
         Q_Sucursal.Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-        Dim Q_Sucursal2 As New TJoin(TTipoJoin.Join_Left, "Sucursal", "S2", True)
+        Dim Q_Sucursal2 As New TJoin(TTipoJoin.Left, "Sucursal", "S2", True)
         Q_Sucursal2.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S2", "Emp_Id"))
         Q_Sucursal2.Where(New TField("TMP", "Suc_Origen"), OperadoresFiltros.Igual, New TField("S2", "Suc_Id"))
 
-        Dim Q_Bodega As New TJoin(TTipoJoin.Join_Left, "Bodega", "C", True)
+        Dim Q_Bodega As New TJoin(TTipoJoin.Left, "Bodega", "C", True)
         Q_Bodega.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
         Q_Bodega.Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
         Q_Bodega.Where(New TField("TMP", "Bodega_Id"), OperadoresFiltros.Igual, New TField("C", "Bodega_Id"))
 
-        Dim Q_Articulo_x_Bodega As New TJoin(TTipoJoin.Join_Left, "Articulo_x_Bodega", "AxB", True)
+        Dim Q_Articulo_x_Bodega As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
         Q_Articulo_x_Bodega.Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
         Q_Articulo_x_Bodega.Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
         Q_Articulo_x_Bodega.Where(New TField("TMP", "Bodega_Id"), OperadoresFiltros.Igual, New TField("AxB", "Bodega_Id"))

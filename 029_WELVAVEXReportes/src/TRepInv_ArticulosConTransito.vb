@@ -30,7 +30,7 @@ Public Class TRepInv_ArticulosConTransito
         ' Ties L to the branch and warehouse of the document in A, so the Sucursales and Bodegas
         ' filters apply to the document's own warehouse. QDocumentos and QOrigen share this join,
         ' and both need A with Emp_Id, Suc_Id and Bodega_Id.
-        Dim JbodegaSugerido As New TJoin(TTipoJoin.IZQUIERDO, "Bodega", "L", True)
+        Dim JbodegaSugerido As New TJoin(TTipoJoin.Left, "Bodega", "L", True)
         With JbodegaSugerido
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("L", "Suc_Id"))
@@ -40,7 +40,7 @@ Public Class TRepInv_ArticulosConTransito
         ' Unlike JbodegaSugerido, the warehouse here is the branch parameter value
         ' E.Parametro_Valor, and the branch comes from C. A query using this join must define
         ' aliases A, C and E, with E filtered to the reception-warehouse parameter.
-        Dim JbodegaDarkStore As New TJoin(TTipoJoin.IZQUIERDO, "Bodega", "L", True)
+        Dim JbodegaDarkStore As New TJoin(TTipoJoin.Left, "Bodega", "L", True)
         With JbodegaDarkStore
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("L", "Suc_Id"))
@@ -49,7 +49,7 @@ Public Class TRepInv_ArticulosConTransito
 
         ' Ties L to the destination of the transfer, so the branch and warehouse filters apply to
         ' the receiving side.
-        Dim JbodegaDestino As New TJoin(TTipoJoin.IZQUIERDO, "Bodega", "L", True)
+        Dim JbodegaDestino As New TJoin(TTipoJoin.Left, "Bodega", "L", True)
         With JbodegaDestino
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
             .Where(New TField("A", "Suc_Destino"), OperadoresFiltros.Igual, New TField("L", "Suc_Id"))
@@ -59,20 +59,20 @@ Public Class TRepInv_ArticulosConTransito
         ' Same as JbodegaDarkStore, but the branch comes from A. It serves queries where A is
         ' Pedido_Encabezado and alias C is either absent, as in QNotaCredito, or stands for the
         ' dispatch header.
-        Dim JbodegaDestinoDark As New TJoin(TTipoJoin.IZQUIERDO, "Bodega", "L", True)
+        Dim JbodegaDestinoDark As New TJoin(TTipoJoin.Left, "Bodega", "L", True)
         With JbodegaDestinoDark
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("L", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("L", "Suc_Id"))
             .Where(New TField("E", "Parametro_Valor"), OperadoresFiltros.Igual, New TField("L", "Bodega_Id"))
         End With
 
-        Dim JDetalleOrdenLocal As New TJoin(TTipoJoin.IZQUIERDO, "Orden_Local_Detalle", "B", True)
+        Dim JDetalleOrdenLocal As New TJoin(TTipoJoin.Left, "Orden_Local_Detalle", "B", True)
         With JDetalleOrdenLocal
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("B", "Orden_Id"))
         End With
-        Dim JSugeridoPedido As New TJoin(TTipoJoin.LEFTOUTER, "Sugerido_Pedido_Orden_Detalle", "C", True)
+        Dim JSugeridoPedido As New TJoin(TTipoJoin.Left, "Sugerido_Pedido_Orden_Detalle", "C", True)
         With JSugeridoPedido
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
@@ -106,22 +106,22 @@ Public Class TRepInv_ArticulosConTransito
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' L is compared to the selected lists. A row whose warehouse has no match in Bodega
             ' has null L columns, fails the list test and is dropped.
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             ' An empty article list adds no filter, so every article is included. Each query below
             ' follows the same rule.
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("B", "Detalle_Transito"), OperadoresFiltros.Igual, New TValue(1))
             ' Keeps only local orders that have no LOC row in Sugerido_Pedido_Orden_Detalle.
             ' Orders linked that way are reported through QDestino and QDestinoDark, so without
             ' this test the same goods would also appear under this query.
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
         End With
 
-        Dim JDetalleOrdenExterior As New TJoin(TTipoJoin.IZQUIERDO, "Orden_Exterior_Detalle", "B", True)
+        Dim JDetalleOrdenExterior As New TJoin(TTipoJoin.Left, "Orden_Exterior_Detalle", "B", True)
         With JDetalleOrdenExterior
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -145,31 +145,31 @@ Public Class TRepInv_ArticulosConTransito
             .From(JDetalleOrdenExterior)
             .From(JbodegaSugerido)
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' Foreign orders count in state AP or AF; local orders count only in AP.
-            .Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Contenido_En_Lista, New TConjunto("'AP','AF'"))
+            .Where(New TField("A", "Orden_Estado"), OperadoresFiltros.En, New TConjunto("'AP','AF'"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("B", "Detalle_Transito"), OperadoresFiltros.Igual, New TValue(1))
         End With
 
         ' The outer join serves only as an existence test. The B.Sugerido_Id null condition in
         ' QDestinoOrigen keeps suggested orders that have no monitor row.
-        Dim JSugeridoMonitor As New TJoin(TTipoJoin.LEFTOUTER, "Sugerido_Monitor_Distribucion", "B", True)
+        Dim JSugeridoMonitor As New TJoin(TTipoJoin.Left, "Sugerido_Monitor_Distribucion", "B", True)
         With JSugeridoMonitor
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("B", "Sugerido_Id"))
         End With
 
-        Dim JSugeridoDetalle As New TJoin(TTipoJoin.IZQUIERDO, "Sugerido_Detalle", "C", True)
+        Dim JSugeridoDetalle As New TJoin(TTipoJoin.Left, "Sugerido_Detalle", "C", True)
         With JSugeridoDetalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("C", "Sugerido_Id"))
         End With
 
-        Dim JProveedor As New TJoin(TTipoJoin.IZQUIERDO, "Proveedor", "D", True)
+        Dim JProveedor As New TJoin(TTipoJoin.Left, "Proveedor", "D", True)
         With JProveedor
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("C", "Proveedor_Id"), OperadoresFiltros.Igual, New TField("D", "Prov_Id"))
@@ -177,13 +177,13 @@ Public Class TRepInv_ArticulosConTransito
         ' Joined by company and branch only, so each branch matches all of its parameter rows.
         ' Every query using this join must also filter E.Parametro_Nombre to
         ' Bodega_RecepcionMercaderia, or each detail line repeats once per parameter.
-        Dim JParametrosSuc As New TJoin(TTipoJoin.IZQUIERDO, "Parametro_Sucursal", "E", True)
+        Dim JParametrosSuc As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "E", True)
         With JParametrosSuc
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
         End With
 
-        Dim JSucursalCedi As New TJoin(TTipoJoin.IZQUIERDO, "Sucursal", "S", True)
+        Dim JSucursalCedi As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
         With JSucursalCedi
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
@@ -199,11 +199,11 @@ Public Class TRepInv_ArticulosConTransito
             .Selected(New TField("", "convert(int,(substring( Orden_Observacion, CHARINDEX(':',Orden_Observacion,0)+1,20)))"))
             .From(New TFrom("Orden_Local_Encabezado", "A", True))
             .From(JSucursalCedi)
-            .Where(New TField("A", "Orden_Observacion"), OperadoresFiltros.Contiene, New TConjunto("sugerido"))
+            .Where(New TField("A", "Orden_Observacion"), OperadoresFiltros.Parecido, New TConjunto("sugerido"))
             .Where(New TField("A", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AN"))
             ' Requires a colon. With none, CHARINDEX returns 0 and the substring would start at
             ' the first character of the observation.
-            .Where(New TField("", "CHARINDEX(':',Orden_Observacion,0)"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("", "CHARINDEX(':',Orden_Observacion,0)"), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("S", "Suc_Cedi"), OperadoresFiltros.Igual, New TValue(1))
         End With
 
@@ -227,20 +227,20 @@ Public Class TRepInv_ArticulosConTransito
             .From(JbodegaDarkStore)
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Sugerido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
-            .Where(New TField("A", "Sugerido_Recibe_CEDI"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("A", "Sugerido_Recibe_CEDI"), OperadoresFiltros.Diferente, New TValue(0))
             ' No value is passed here; the list comes from the QDestinoOrigenDark subquery.
-            .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.No_Contenido_En_Lista, Nothing, QDestinoOrigenDark)
+            .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.No_En, Nothing, QDestinoOrigenDark)
             ' Suggested orders already in Sugerido_Monitor_Distribucion are left out here. QPedido
             ' starts from that table and reports their orders instead.
-            .Where(New TField("B", "Sugerido_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("B", "Sugerido_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             ' The expression is repeated here because a SQL Where cannot use a column alias. Lines
             ' with no paid quantity left are skipped.
-            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor, New TValue(0))
             ' Prov_Distribuye is 1 here and 0 in QDestino and QDestinoDark, so the supplier flag
             ' splits suggested orders between these queries.
             .Where(New TField("D", "Prov_Distribuye"), OperadoresFiltros.Igual, New TValue(1))
@@ -248,7 +248,7 @@ Public Class TRepInv_ArticulosConTransito
 
         End With
 
-        Dim JSugeridoPedidoDestino As New TJoin(TTipoJoin.IZQUIERDO, "Sugerido_Pedido_Orden_Detalle", "B", True)
+        Dim JSugeridoPedidoDestino As New TJoin(TTipoJoin.Left, "Sugerido_Pedido_Orden_Detalle", "B", True)
         With JSugeridoPedidoDestino
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Sugerido_Id"), OperadoresFiltros.Igual, New TField("B", "Sugerido_Id"))
@@ -257,13 +257,13 @@ Public Class TRepInv_ArticulosConTransito
 
         ' Links to the local order named in Sugerido_Pedido_Orden_Detalle.Documento_Id. F supplies
         ' Suc_Origen and the AP state test.
-        Dim JOrdenLocalEncabezado As New TJoin(TTipoJoin.IZQUIERDO, "Orden_Local_Encabezado", "F", True)
+        Dim JOrdenLocalEncabezado As New TJoin(TTipoJoin.Left, "Orden_Local_Encabezado", "F", True)
         With JOrdenLocalEncabezado
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("F", "Suc_Id"))
             .Where(New TField("B", "Documento_Id"), OperadoresFiltros.Igual, New TField("F", "Orden_Id"))
         End With
-        Dim JBoletaCEDIEncabezado_Hist As New TJoin(TTipoJoin.LEFTOUTER, "Boleta_Local_Encabezado_Hist", "G", True)
+        Dim JBoletaCEDIEncabezado_Hist As New TJoin(TTipoJoin.Left, "Boleta_Local_Encabezado_Hist", "G", True)
         With JBoletaCEDIEncabezado_Hist
             .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("G", "Suc_Id"))
@@ -292,28 +292,28 @@ Public Class TRepInv_ArticulosConTransito
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Sugerido_Tipo"), OperadoresFiltros.Igual, New TValue(2))
             .Where(New TField("A", "Sugerido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
-            .Where(New TField("A", "Sugerido_Recibe_CEDI"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("A", "Sugerido_Recibe_CEDI"), OperadoresFiltros.Diferente, New TValue(0))
             ' Unlike in JSugeridoPedido, Tipo_Doc sits in the Where here. This join must find a
             ' matching row rather than prove that none exists.
             .Where(New TField("B", "Tipo_Doc"), OperadoresFiltros.Igual, New TValue("LOC"))
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
-            .Where(New TField("C", "Proveedor_ID"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            .Where(New TField("C", "Proveedor_ID"), OperadoresFiltros.Mayor, New TValue(0))
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("D", "Prov_Distribuye"), OperadoresFiltros.Igual, New TValue(0))
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
             ' Keeps only local orders with no row in Boleta_Local_Encabezado_Hist. The LEFTOUTER
             ' join lets those rows through with null columns.
-            .Where(New TField("G", "Emp_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
+            .Where(New TField("G", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
             .Where(New TField("F", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             ' Keeps only local orders placed by a branch other than that of the suggested-order
             ' line, and Suc_Origen then names that branch. QDestinoDark takes the equal-branch
             ' case.
-            .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Distinto, New TField("C", "Suc_Id"))
+            .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Diferente, New TField("C", "Suc_Id"))
         End With
 
         'Dark
@@ -342,16 +342,16 @@ Public Class TRepInv_ArticulosConTransito
             ' separates the two queries.
             .Where(New TField("A", "Sugerido_Recibe_CEDI"), OperadoresFiltros.Igual, New TValue(0))
             .Where(New TField("B", "Tipo_Doc"), OperadoresFiltros.Igual, New TValue("LOC"))
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
-            .Where(New TField("C", "Proveedor_ID"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            .Where(New TField("C", "Proveedor_ID"), OperadoresFiltros.Mayor, New TValue(0))
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TExpOperation(New TField("C", "Cantidad"), OperacionExp.Resta, New TField("C", "Bonificado")), OperadoresFiltros.Mayor, New TValue(0))
             .Where(New TField("D", "Prov_Distribuye"), OperadoresFiltros.Igual, New TValue(0))
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
-            .Where(New TField("G", "Emp_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
+            .Where(New TField("G", "Emp_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
             .Where(New TField("F", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
@@ -359,7 +359,7 @@ Public Class TRepInv_ArticulosConTransito
 
         '----------------------------- OTROS DOCUMENTOS -----------------------------
         '------Movimiento de traslado
-        Dim JMov_Inventario_Detalle As New TJoin(TTipoJoin.IZQUIERDO, "Mov_Inventario_Detalle", "B", True)
+        Dim JMov_Inventario_Detalle As New TJoin(TTipoJoin.Left, "Mov_Inventario_Detalle", "B", True)
         With JMov_Inventario_Detalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
@@ -367,7 +367,7 @@ Public Class TRepInv_ArticulosConTransito
             .Where(New TField("A", "Mov_Id"), OperadoresFiltros.Igual, New TField("B", "Mov_Id"))
         End With
 
-        Dim Jtipo_Mov_Inventario As New TJoin(TTipoJoin.IZQUIERDO, "Tipo_Mov_Inventario", "C", True)
+        Dim Jtipo_Mov_Inventario As New TJoin(TTipoJoin.Left, "Tipo_Mov_Inventario", "C", True)
         With Jtipo_Mov_Inventario
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Tipo_Id"), OperadoresFiltros.Igual, New TField("C", "Tipo_Id"))
@@ -394,34 +394,34 @@ Public Class TRepInv_ArticulosConTransito
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' Movements within a single branch are left out; only transfers between branches
             ' count.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Distinto, New TField("A", "Suc_Destino"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TField("A", "Suc_Destino"))
             'Bodegas
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("A", "Mov_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("C", "Tipo_Tipo_Movimiento"), OperadoresFiltros.Igual, New TValue(2))
-            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
         End With
 
         '-----S e m i d e p o s i t o s-----------------------------------
-        Dim Join_Pedido_Detalle As New TJoin(TTipoJoin.IZQUIERDO, "Pedido_Detalle", "B", True)
+        Dim Join_Pedido_Detalle As New TJoin(TTipoJoin.Left, "Pedido_Detalle", "B", True)
         With Join_Pedido_Detalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("B", "Pedido_Id"))
         End With
 
-        Dim Join_Pedido_Encabezado As New TJoin(TTipoJoin.IZQUIERDO, "Pedido_Encabezado", "C", True)
+        Dim Join_Pedido_Encabezado As New TJoin(TTipoJoin.Left, "Pedido_Encabezado", "C", True)
         With Join_Pedido_Encabezado
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("C", "Pedido_Id"))
         End With
 
-        Dim JBoleta_Cedi_Encabezado_Hist As New TJoin(TTipoJoin.LEFTOUTER, "Boleta_Cedi_Encabezado_Hist", "D", True)
+        Dim JBoleta_Cedi_Encabezado_Hist As New TJoin(TTipoJoin.Left, "Boleta_Cedi_Encabezado_Hist", "D", True)
         With JBoleta_Cedi_Encabezado_Hist
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
@@ -431,7 +431,7 @@ Public Class TRepInv_ArticulosConTransito
         ' This join follows the same rule as JParametrosSuc but is keyed on the detail line's
         ' branch. The Parametro_Nombre filter in each query narrows it to the reception-warehouse
         ' row.
-        Dim JBodegaCEDI As New TJoin(TTipoJoin.LEFTOUTER, "Parametro_Sucursal", "E", True)
+        Dim JBodegaCEDI As New TJoin(TTipoJoin.Left, "Parametro_Sucursal", "E", True)
         With JBodegaCEDI
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
@@ -460,16 +460,16 @@ Public Class TRepInv_ArticulosConTransito
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("C", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             'Bodegas
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' Orders that already have a row in Boleta_Cedi_Encabezado_Hist are left out. The
             ' LEFTOUTER join keeps the rest with null columns.
-            .Where(New TField("D", "Boleta_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
+            .Where(New TField("D", "Boleta_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
-            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
         End With
 
         With QNotaCredito
@@ -490,24 +490,24 @@ Public Class TRepInv_ArticulosConTransito
             'Condiciones
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             'Bodegas
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
-            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("B", "Detalle_Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
         End With
 
-        Dim JInv_Despacho_Encabezado As New TJoin(TTipoJoin.IZQUIERDO, "Inv_Despacho_Encabezado", "C", True)
+        Dim JInv_Despacho_Encabezado As New TJoin(TTipoJoin.Left, "Inv_Despacho_Encabezado", "C", True)
         With JInv_Despacho_Encabezado
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TField("C", "Pedido_Id"))
         End With
 
-        Dim JInv_Despacho_Detalle As New TJoin(TTipoJoin.IZQUIERDO, "Inv_Despacho_Detalle", "D", True)
+        Dim JInv_Despacho_Detalle As New TJoin(TTipoJoin.Left, "Inv_Despacho_Detalle", "D", True)
         With JInv_Despacho_Detalle
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
             .Where(New TField("C", "CEDI_Id"), OperadoresFiltros.Igual, New TField("D", "CEDI_Id"))
@@ -521,7 +521,7 @@ Public Class TRepInv_ArticulosConTransito
         End With
 
         ' Matched down to the sub-order, so a receipt for one sub-order does not hide the others.
-        Dim JBoleta_Cedi_Encabezado_Hist_Mov As New TJoin(TTipoJoin.LEFTOUTER, "Boleta_Cedi_Encabezado_Hist", "G", True)
+        Dim JBoleta_Cedi_Encabezado_Hist_Mov As New TJoin(TTipoJoin.Left, "Boleta_Cedi_Encabezado_Hist", "G", True)
         With JBoleta_Cedi_Encabezado_Hist_Mov
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
             .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("G", "Suc_Id"))
@@ -552,15 +552,15 @@ Public Class TRepInv_ArticulosConTransito
             'Condiciones
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             'Bodegas
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' Takes orders in state PR whose dispatch is not in state NO and is not yet billed.
             ' QNotaCompra takes orders in state RE.
             .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("PR"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TField("C", "Desp_Estado"), OperadoresFiltros.Distinto, New TValue("NO"))
+            .Where(New TField("C", "Desp_Estado"), OperadoresFiltros.Diferente, New TValue("NO"))
             .Where(New TField("C", "Desp_Facturado"), OperadoresFiltros.Igual, New TValue(0))
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
         End With
@@ -586,18 +586,18 @@ Public Class TRepInv_ArticulosConTransito
             'Condiciones
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             'Bodegas
-            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+            .Where(New TField("L", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("L", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("A", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue("RE"))
             If _Param.Articulos <> "" Then
-                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Articulos))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             ' Excludes dispatch states RE, NO and EN, and any sub-order that already has a row in
             ' Boleta_Cedi_Encabezado_Hist.
-            .Where(New TField("C", "Desp_Estado"), OperadoresFiltros.No_Contenido_En_Lista, New TConjunto("'RE','NO','EN'"))
+            .Where(New TField("C", "Desp_Estado"), OperadoresFiltros.No_En, New TConjunto("'RE','NO','EN'"))
             .Where(New TField("C", "Desp_Facturado"), OperadoresFiltros.Igual, New TValue(0))
             .Where(New TField("E", "Parametro_Nombre"), OperadoresFiltros.Igual, New TValue("Bodega_RecepcionMercaderia"))
-            .Where(New TField("G", "Boleta_Id"), OperadoresFiltros.Es_Null, New TValue("NULL"))
+            .Where(New TField("G", "Boleta_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
         End With
 
 
@@ -615,31 +615,31 @@ Public Class TRepInv_ArticulosConTransito
 
         '----------------------FINALIZAR UNION-----------------------------
 
-        Dim JArticulo As New TJoin(TTipoJoin.IZQUIERDO, "Articulo", "B", True)
+        Dim JArticulo As New TJoin(TTipoJoin.Left, "Articulo", "B", True)
         With JArticulo
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("TMP", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
         End With
-        Dim JSucursal As New TJoin(TTipoJoin.IZQUIERDO, "Sucursal", "S", True)
+        Dim JSucursal As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
         With JSucursal
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
         End With
 
-        Dim JSucursal2 As New TJoin(TTipoJoin.LEFTOUTER, "Sucursal", "S2", True)
+        Dim JSucursal2 As New TJoin(TTipoJoin.Left, "Sucursal", "S2", True)
         With JSucursal2
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("S2", "Emp_Id"))
             .Where(New TField("TMP", "Suc_Origen"), OperadoresFiltros.Igual, New TField("S2", "Suc_Id"))
         End With
 
-        Dim JBodega As New TJoin(TTipoJoin.IZQUIERDO, "Bodega", "C", True)
+        Dim JBodega As New TJoin(TTipoJoin.Left, "Bodega", "C", True)
         With JBodega
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
             .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("C", "Suc_Id"))
             .Where(New TField("TMP", "Bodega_Id"), OperadoresFiltros.Igual, New TField("C", "Bodega_Id"))
         End With
 
-        Dim JArt_x_Bod As New TJoin(TTipoJoin.IZQUIERDO, "Articulo_x_Bodega", "AxB", True)
+        Dim JArt_x_Bod As New TJoin(TTipoJoin.Left, "Articulo_x_Bodega", "AxB", True)
         With JArt_x_Bod
             .Where(New TField("TMP", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxB", "Emp_Id"))
             .Where(New TField("TMP", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxB", "Suc_Id"))
@@ -675,7 +675,7 @@ Public Class TRepInv_ArticulosConTransito
             .From(JSucursal2)
             ' Removes the zero quantities that the order queries produce from negative values, and
             ' any null quantities.
-            .Where(New TField("TMP", "Cantidad"), OperadoresFiltros.Mayor_Que, New TValue(0))
+            .Where(New TField("TMP", "Cantidad"), OperadoresFiltros.Mayor, New TValue(0))
             ' Rows are sorted by ids, not names. The union order does not determine row order.
             .OrdenBy(New TField("TMP", "Suc_Id"), TipoOrden.Ascendente)
             .OrdenBy(New TField("TMP", "Bodega_Id"), TipoOrden.Ascendente)
@@ -708,8 +708,8 @@ Public Class TRepInv_ArticulosConTransito
                 .Selected(New TField("A", "Bodega_Id"))
                 .From(New TFrom("Bodega", "A", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Sucursales))
-                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Contenido_En_Lista, New TConjunto(_Param.Bodegas))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
                 If .Open Then
                     If .RowCount > 0 Then
                         Return .Data

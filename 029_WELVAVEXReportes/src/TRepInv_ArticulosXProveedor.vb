@@ -21,24 +21,24 @@ Public Class TRepInv_ArticulosXProveedor
             .From(New TFrom("Proveedor", "B", True))
             .From(New TFrom("Articulo", "C", True))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual_que, New TValue(Me._Param.Empresa))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             ' This keeps supplier ids between Valor_Minimo and Valor_Maximo, with both bounds
             ' included.
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Mayor_Igual_que, New TValue(Me._Param.Valor_Minimo))
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Menor_Igual_que, New TValue(Me._Param.Valor_Maximo))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Valor_Minimo))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Valor_Maximo))
 
             ' When Articulos is Nothing or empty, every item of the chosen suppliers is listed.
             If  not string.IsNullOrEmpty(Me._Param.Articulos) Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Esta_Contenido, New TConjunto(Me._Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Articulos))
             End If
 
             ' These equalities act as joins, so pairs whose supplier or item row is missing are
             ' dropped.
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual_que, New TField("A", "Prov_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
 
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual_que, New TField("A", "Articulo_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
             ' Rows come grouped by supplier, with items ascending within each supplier.
             .OrdenBy("A", "Prov_Id", TipoOrden.Ascendente)
             .OrdenBy("A", "Articulo_Id", TipoOrden.Ascendente)

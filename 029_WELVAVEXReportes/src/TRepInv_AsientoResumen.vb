@@ -77,7 +77,7 @@ Public Class TRepInv_AsientoResumen
             .From(New WELVAVEX.AccesoDatos.TFrom("Seg_Usuario", "U", True))
 
             .Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-            .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.In_, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
             ' Sucursal is tied to the company by value rather than to A.Emp_id. Since A.Emp_id is
             ' fixed to the same value above, the result is the same.
             .Where(New WELVAVEX.AccesoDatos.TField("S", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
@@ -89,8 +89,8 @@ Public Class TRepInv_AsientoResumen
             ' The creation date is cut to day text, so both bounds are inclusive and the time of
             ' day is ignored. Eight-digit, year-first text sorts in date order, which lets a text
             ' comparison stand for a date comparison.
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Asiento_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_o_Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Asiento_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_o_Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Asiento_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("A", "Asiento_Fecha_Crea"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin))
 
             .OrdenBy("A", "Asiento_Tipo", TipoOrden.Descendente)
             .OrdenBy("A", "Asiento_Cuenta_Conta", TipoOrden.Descendente)

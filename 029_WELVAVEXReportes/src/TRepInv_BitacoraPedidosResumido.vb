@@ -12,26 +12,26 @@ Public Class TRepInv_BitacoraPedidosResumido
     End Sub
     Protected Overrides Sub Generar_Query()
 
-        Dim J1 As TJoin = New TJoin(TTipoJoin.JOIN, "Pedido_Detalle", "D", True)
+        Dim J1 As TJoin = New TJoin(TTipoJoin.Inner, "Pedido_Detalle", "D", True)
         With J1
             .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id "))
             .Where(New TField("P", "Suc_Id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id "))
             .Where(New TField("P", "Pedido_Id"), OperadoresFiltros.Igual, New TField("D", "Pedido_Id "))
         End With
 
-        Dim J2 As TJoin = New TJoin(TTipoJoin.JOIN, "Articulo_Info", "A", True)
+        Dim J2 As TJoin = New TJoin(TTipoJoin.Inner, "Articulo_Info", "A", True)
         With J2
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id "))
             .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id "))
         End With
 
-        Dim J3 As TJoin = New TJoin(TTipoJoin.JOIN, "Casa", "C", True)
+        Dim J3 As TJoin = New TJoin(TTipoJoin.Inner, "Casa", "C", True)
         With J3
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id "))
             .Where(New TField("C", "Casa_Id"), OperadoresFiltros.Igual, New TField("A", "Casa_Id "))
         End With
 
-        Dim J4 As TJoin = New TJoin(TTipoJoin.JOIN, "Categoria_Articulo", "T", True)
+        Dim J4 As TJoin = New TJoin(TTipoJoin.Inner, "Categoria_Articulo", "T", True)
         With J4
             .Where(New TField("T", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id "))
             .Where(New TField("T", "Categoria_Id"), OperadoresFiltros.Igual, New TField("A", "Categoria_Id "))
@@ -49,7 +49,7 @@ Public Class TRepInv_BitacoraPedidosResumido
             .Selected(New TSum(New TField("D", "Detalle_Cantidad"), "Detalle_Cantidad"))
             .Selected(New TSum(New TField("D", "Detalle_Sugerido_Diferencia"), "Detalle_Sugerido_Diferencia"))
             .Selected(New TSum(New TField("D", "Detalle_Costo_Bruto"), "Detalle_Costo_Bruto"))
-            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Costo_Bruto"), OperacionExp.Multiplicar,
+            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Costo_Bruto"), OperacionExp.Mult,
                                                  New TField("D", "Detalle_Cantidad")), "Total"))
 
             .From(New TFrom("Pedido_Encabezado", "P", True))
@@ -58,14 +58,14 @@ Public Class TRepInv_BitacoraPedidosResumido
             .From(J3)
             .From(J4)
             .Where(New TField("P", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("P", "Suc_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Sucursales))
+            .Where(New TField("P", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("P", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
-            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end day plus one day is used as the bound, so the whole end day is included, as
             ' in the detailed report.
             .Where(New TField("P", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
-            .Where(New TField("T", "Categoria_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Categorias))
-            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.IN_Esta_Contenido, New TConjunto(_Param.Casas))
+            .Where(New TField("T", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
+            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             ' Every selected column that is not a TSum must also appear in GroupBy. A field added
             ' to Selected needs a matching GroupBy here.
             .GroupBy("D", "Articulo_Id")

@@ -69,11 +69,11 @@ Public Class TRepInv_BoletaCEDIResumen
             .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_En, New TConjunto(Me._Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
             ' Creation dates are formatted as DD_MM_YYYY text before they are compared with
             ' Fecha_Inicio and Fecha_Fin, so the parameters must use that same format.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_Igual_Que, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_Igual_Que, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             ' Only one status per run. The same filter is repeated on the archive query, so
             ' both halves return the same status.
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
@@ -113,9 +113,9 @@ Public Class TRepInv_BoletaCEDIResumen
             .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Cedi_Id"))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_En, New TConjunto(Me._Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_Igual_Que, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_Igual_Que, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
 
             ' Sorting by Boleta_Id is declared only on the archive query, which is the last
@@ -192,11 +192,11 @@ Public Class TRepInv_BoletaExteriorDetalle
             .From(New TFrom("Articulo_Info", "D", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_En, New TConjunto(Me._Param.Sucursales))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_Igual_Que, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_Igual_Que, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             If Not Me._Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Esta_En, New TConjunto(Me._Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Articulos))
             End If
             ' Status is filtered on the header (BE), and the receipt date also comes from BE,
             ' not from the detail lines.

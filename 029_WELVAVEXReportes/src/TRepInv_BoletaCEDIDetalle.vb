@@ -71,41 +71,41 @@ Public Class TRepInv_BoletaCEDIDetalle
             .From(New TFrom("Sucursal", "E", True))
 
             If Not _Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._In, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             ' Only one status is requested, so every row carries the same status text.
-            .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros._Igual, New TValue(_Param.Estado))
+            .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
             ' INNER JOINs
-            .Where(New TField("BE", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("BE", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            .Where(New TField("BE", "Bodega_Id"), OperadoresFiltros._Igual, New TField("A", "Bodega_Id"))
-            .Where(New TField("BE", "Boleta_Id"), OperadoresFiltros._Igual, New TField("A", "Boleta_Id"))
+            .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("BE", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("BE", "Boleta_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Id"))
 
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros._Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
 
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' INNER JOINs
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("BE", "Emp_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("BE", "Emp_Id"))
             ' E is a second alias of Sucursal, joined through Cedi_Id instead of Suc_Id, so
             ' Cedi_Nombre is the distribution center's branch name and not the receiving branch's
             ' name.
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros._Igual, New TField("BE", "Cedi_Id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("BE", "Cedi_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Creation dates are turned into day-month-year text before they are compared, so
             ' Fecha_Inicio and Fecha_Fin must be given in that same text form.
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -140,39 +140,39 @@ Public Class TRepInv_BoletaCEDIDetalle
             .From(New TFrom("Sucursal", "E", True))
 
             If Not _Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._In, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros._Igual, New TValue(_Param.Estado))
+            .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
             ' INNER JOINs
-            .Where(New TField("BE", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("BE", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            .Where(New TField("BE", "Bodega_Id"), OperadoresFiltros._Igual, New TField("A", "Bodega_Id"))
-            .Where(New TField("BE", "Boleta_Id"), OperadoresFiltros._Igual, New TField("A", "Boleta_Id"))
+            .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("BE", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("BE", "Boleta_Id"), OperadoresFiltros.Igual, New TField("A", "Boleta_Id"))
 
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Suc_Id"), OperadoresFiltros._Igual, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros._Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
 
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("D", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' INNER JOINs
-            .Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TField("BE", "Emp_Id"))
-            .Where(New TField("E", "Suc_Id"), OperadoresFiltros._Igual, New TField("BE", "Cedi_Id"))
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("BE", "Emp_Id"))
+            .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TField("BE", "Cedi_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros._Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros._Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Ordering by Boleta_Id is set only on the archived query, the last one in the union.
             ' The current query declares none.
-            .OrdenBy("A", "Boleta_Id", TipoOrden.ASC)
+            .OrdenBy("A", "Boleta_Id", TipoOrden.Ascendente)
 
         End With
 

@@ -55,12 +55,12 @@ Public Class TRepInv_BoletaExteriorResumen
             .From(New TFrom("Sucursal", "B", True))
             .From(New TFrom("Bodega", "C", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN_, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Both dates are compared as month-day-year text, so Fecha_Inicio and Fecha_Fin must
             ' come in that same format.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MES_DIA_ANO), OperadoresFiltros.Mayor_igual_que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MES_DIA_ANO), OperadoresFiltros.Menor_igual_que, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MMddYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MMddYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
             ' A branch is keyed by company and branch; a warehouse also needs its own id, so all

@@ -23,7 +23,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
 
         ' One join object is shared by both queries in either branch, so editing it changes both.
         ' Being an inner join, it drops detail lines whose article has no Articulo_Info row.
-        Dim vJoinarticulos As New TJoin(TTipoJoin.Inner_Join, "Articulo_Info", "E", True)
+        Dim vJoinarticulos As New TJoin(TTipoJoin.Inner, "Articulo_Info", "E", True)
         vJoinarticulos.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
         vJoinarticulos.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
 
@@ -44,11 +44,11 @@ Public Class TRepInv_BoletaLocalCantEntrada
         ' must stay in step with the dataset the report binds to.
         If _Param.Detallado Then
             Dim Impuesto = New TExpOperation(New TField("A", "Detalle_Impuesto"),
-                                             OperacionExp.Multicacion,
+                                             OperacionExp.Mult,
                                              New TField("A", "Detalle_Cantidad_Entrada"))
 
             Dim BonIpuesto = New TExpOperation(New TField("A", "Detalle_Impuesto"),
-                                              OperacionExp.Multicacion,
+                                              OperacionExp.Mult,
                                               New TField("A", "Detalle_Bonificacion"))
             Dim ImpuestoTotal = New TExpOperation(Impuesto,
                                              OperacionExp.Suma,
@@ -63,7 +63,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
             SetImpuesto.AddWhen(New TValue(True), ImpuestoTotal)
 
             Dim CostoNeto = New TExpOperation(New TField("A", "Detalle_Costo_Neto"),
-                                             OperacionExp.Multicacion,
+                                             OperacionExp.Mult,
                                              New TField("A", "Detalle_Cantidad_Entrada"))
 
             Dim CostoNetoTotal = New TExpOperation(CostoNeto,
@@ -102,17 +102,17 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 ' included here. The alias keeps the source column name, so the report reads a
                 ' line total under a per-unit name.
                 .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Costo_Bruto"))
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Descuento"))
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Pronto_Pago"))
 
@@ -121,7 +121,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Selected(SetImpuesto)
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"),
-                                       OperacionExp.Multicacion,
+                                       OperacionExp.Mult,
                                        New TField("A", "Detalle_Cantidad_Entrada"),
                                        "Detalle_Gasto"))
 
@@ -136,16 +136,16 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .From(New TFrom("Proveedor", "D", True))
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' Fecha_Fin.AddDays(1) with a strict "less than" makes the last day inclusive. If
                 ' Fecha_Fin is midnight of day D, the bound becomes midnight of D+1, so a slip
                 ' stamped late on D is still counted. Using Menor_Igual_Que on Fecha_Fin alone
                 ' would drop those slips.
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 ' Articles are filtered only when the caller has not asked for all of them.
                 If Not _Param.TodosArticulos Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Articulos))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
                 ' A run returns slips in exactly one state, the one given in _Param.Estado.
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
@@ -219,17 +219,17 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Selected(New TField("A", "Detalle_Cantidad_Entrada"))
                 .Selected(New TField("A", "Detalle_Bonificacion"))
                 .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Costo_Bruto"))
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Descuento"))
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_Pronto_Pago"))
 
@@ -238,7 +238,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Selected(SetImpuesto)
 
                 .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"),
-                                       OperacionExp.Multicacion,
+                                       OperacionExp.Mult,
                                        New TField("A", "Detalle_Cantidad_Entrada"),
                                        "Detalle_Gasto"))
 
@@ -250,11 +250,11 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .From(New TFrom("Proveedor", "D", True))
 
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 If Not _Param.TodosArticulos Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Articulos))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
@@ -311,11 +311,11 @@ Public Class TRepInv_BoletaLocalCantEntrada
         Else
 
             Dim ImpuestoBonificacion = New TExpOperation(New TField("A", "Detalle_Impuesto"),
-                                             OperacionExp.Multicacion,
+                                             OperacionExp.Mult,
                                              New TField("A", "Detalle_Bonificacion"))
 
             Dim CostoNeto = New TExpOperation(New TField("A", "Detalle_Costo_Neto"),
-                                             OperacionExp.Multicacion,
+                                             OperacionExp.Mult,
                                              New TField("A", "Detalle_Cantidad_Entrada"))
 
             Dim CostoNetoBonifica = New TExpOperation(CostoNeto,
@@ -350,7 +350,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Selected(New TField("A", "Detalle_Bonificacion"))
                 .Selected(New TField("A", "Detalle_Bonifica_CalcIV"))
                 .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_SubTotal_Bruto"))
                 ' In summary mode discount, tax, expense and gross cost are returned per unit,
@@ -406,12 +406,12 @@ Public Class TRepInv_BoletaLocalCantEntrada
                        New TField("S", "Suc_Id"))
 
                 .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
                 If Not _Param.TodosArticulos Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Articulos))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
             End With
             With vQueryHist
@@ -433,7 +433,7 @@ Public Class TRepInv_BoletaLocalCantEntrada
                 .Selected(New TField("A", "Detalle_Bonificacion"))
                 .Selected(New TField("A", "Detalle_Bonifica_CalcIV"))
                 .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"),
-                                OperacionExp.Multicacion,
+                                OperacionExp.Mult,
                                 New TField("A", "Detalle_Cantidad_Entrada"),
                                 "Detalle_SubTotal_Bruto"))
                 .Selected(New TField("A", "Detalle_Descuento"))
@@ -483,12 +483,12 @@ Public Class TRepInv_BoletaLocalCantEntrada
                        New TField("S", "Suc_Id"))
 
                 .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor_que, New TValue(_Param.Fecha_Fin.AddDays(1)))
+                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
                 If Not _Param.TodosArticulos Then
-                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Articulos))
+                    .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 End If
             End With
 

@@ -53,15 +53,15 @@ Public Class TRepInv_BoletaLocalCantFactura
         ' Detallado selects line-level totals or the summary column set. LlenarDataSet tests the
         ' same flag to name the table, so both must stay in step.
         If _Param.Detallado = True Then
-            Dim iva_cantfac As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"))
-            Dim iva_bonif As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Bonificacion"))
+            Dim iva_cantfac As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"))
+            Dim iva_bonif As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Mult, New TField("A", "Detalle_Bonificacion"))
             Dim suma_iva_bonif As New TExpOperation(iva_cantfac, OperacionExp.Suma, iva_bonif)
             ' When Detalle_Bonifica_CalcIV is True, tax also covers bonus units. Example: Impuesto
             ' 1.3, Facturada 10, Bonificacion 2 gives 13 + 2.6 = 15.6; otherwise 13.
             Dim CA_iva_total As New TCase(New TField("A", "Detalle_Bonifica_CalcIV"), iva_cantfac, "Detalle_Impuesto")
             CA_iva_total.AddWhen(New TValue(True), suma_iva_bonif)
 
-            Dim total_cantfact As New TExpOperation(New TField("A", "Detalle_Costo_Neto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"))
+            Dim total_cantfact As New TExpOperation(New TField("A", "Detalle_Costo_Neto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"))
             Dim suma_bonificion As New TExpOperation(total_cantfact, OperacionExp.Suma, iva_bonif)
             ' Net cost is Costo_Neto × Facturada, plus Impuesto × Bonificacion when
             ' Detalle_Bonifica_CalcIV is True. Example: Costo_Neto 5, Facturada 10, Impuesto 1.3,
@@ -93,12 +93,12 @@ Public Class TRepInv_BoletaLocalCantFactura
                 ' Bruto, discount, early-payment and expense are per-unit values multiplied by
                 ' invoiced quantity only. Bonus units add nothing to them, and the aliases keep
                 ' the per-unit names while holding line totals.
-                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Costo_Bruto"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Descuento"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Pronto_Pago"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Costo_Bruto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Descuento"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Pronto_Pago"))
                 .Selected(CA_costoNeto_Total)
                 .Selected(CA_iva_total)
-                .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Gasto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Gasto"))
                 .From(New TFrom("Boleta_Local_Detalle", "A", True))
                 .From(J1)
                 .From(New TFrom("Boleta_Local_Encabezado", "BE", True))
@@ -106,14 +106,14 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .From(New TFrom("Bodega", "C", True))
                 .From(New TFrom("Proveedor", "D", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The upper bound is the day after Fecha_Fin with a strict less-than, so slips
                 ' stamped at any time on the last day are included. For example, a Fecha_Fin of
                 ' midnight on day N yields Boleta_Fecha < midnight of day N+1.
                 .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 ' The article list filter is added only when the user did not choose all articles.
-                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 ' This compares the raw code in BE.Boleta_Estado, not the label built by
                 ' CA_BoletaEstado, so _Param.Estado must hold a code such as "AP", not "APLICADO".
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
@@ -151,12 +151,12 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .Selected(New TField("A", "Detalle_Art_Nombre"))
                 .Selected(New TField("A", "Detalle_Cantidad_Facturada", "Detalle_Cantidad_Entrada"))
                 .Selected(New TField("A", "Detalle_Bonificacion"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Costo_Bruto"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Descuento"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Pronto_Pago"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Costo_Bruto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Descuento"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Descuento"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Pronto_Pago"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Pronto_Pago"))
                 .Selected(CA_costoNeto_Total)
                 .Selected(CA_iva_total)
-                .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Gasto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Gasto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_Gasto"))
                 .From(New TFrom("Boleta_Local_Detalle_Hist", "A", True))
                 .From(J1)
                 .From(New TFrom("Boleta_Local_Encabezado_Hist", "BE", True))
@@ -164,10 +164,10 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .From(New TFrom("Bodega", "C", True))
                 .From(New TFrom("Proveedor", "D", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
-                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
                 'Enlace de tablas
@@ -188,8 +188,8 @@ Public Class TRepInv_BoletaLocalCantFactura
         Else
 
             'Agrega Campos
-            Dim iva_bonif As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Bonificacion"))
-            Dim costoNeto As New TExpOperation(New TField("A", "Detalle_Costo_Neto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"))
+            Dim iva_bonif As New TExpOperation(New TField("A", "Detalle_Impuesto"), OperacionExp.Mult, New TField("A", "Detalle_Bonificacion"))
+            Dim costoNeto As New TExpOperation(New TField("A", "Detalle_Costo_Neto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"))
             Dim costoNeto_Bonif As New TExpOperation(costoNeto, OperacionExp.Suma, iva_bonif)
             ' Same net-cost rule as the detailed branch, aliased Detalle_Total. Example:
             ' Costo_Neto 5 × Facturada 10 = 50, plus Impuesto 1.3 × Bonificacion 2 = 52.6 when the
@@ -213,7 +213,7 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .Selected(New TField("A", "Detalle_Cantidad_Scaneo"))
                 .Selected(New TField("A", "Detalle_Bonificacion"))
                 .Selected(New TField("A", "Detalle_Bonifica_CalcIV"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_SubTotal_Bruto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_SubTotal_Bruto"))
                 .Selected(New TField("A", "Detalle_Descuento"))
                 .Selected(New TField("A", "Detalle_Impuesto"))
                 .Selected(New TField("A", "Detalle_Gasto"))
@@ -237,13 +237,13 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .Where(New TField("BE", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
                 'Filtros Principales
                 .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
                 ' The summary queries skip Boleta_Id 0; the detailed queries have no such filter.
-                .Where(New TField("BE", "Boleta_id"), OperadoresFiltros.Distinto, New TValue(0))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("BE", "Boleta_id"), OperadoresFiltros.Diferente, New TValue(0))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
-                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End With
             With SQL2
                 .Selected(New TField("S", "Suc_id"))
@@ -262,7 +262,7 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .Selected(New TField("A", "Detalle_Cantidad_Scaneo"))
                 .Selected(New TField("A", "Detalle_Bonificacion"))
                 .Selected(New TField("A", "Detalle_Bonifica_CalcIV"))
-                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Multiplicacion, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_SubTotal_Bruto"))
+                .Selected(New TExpOperation(New TField("A", "Detalle_Costo_Bruto"), OperacionExp.Mult, New TField("A", "Detalle_Cantidad_Facturada"), "Detalle_SubTotal_Bruto"))
                 .Selected(New TField("A", "Detalle_Descuento"))
                 .Selected(New TField("A", "Detalle_Impuesto"))
                 .Selected(New TField("A", "Detalle_Gasto"))
@@ -284,12 +284,12 @@ Public Class TRepInv_BoletaLocalCantFactura
                 .Where(New TField("BE", "Suc_id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
                 'Filtros Principales
                 .Where(New TField("BE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-                .Where(New TField("BE", "Boleta_id"), OperadoresFiltros.Distinto, New TValue(0))
-                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("BE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("BE", "Boleta_id"), OperadoresFiltros.Diferente, New TValue(0))
+                .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 .Where(New TField("BE", "Boleta_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
                 .Where(New TField("BE", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
-                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                If _Param.TodosArticulos = False Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End With
         End If
 

@@ -55,24 +55,24 @@ Public Class TRepInv_BoletaLocalResumen
             .From(New TFrom("Sucursal", "B",TRUE))
             .From(New TFrom("Bodega", "C",TRUE))
             .From(New TFrom("Proveedor", "D",TRUE))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual_que, New TValue(Me._Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_Contenido, New TConjunto(Me._Param.Sucursales))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
             ' The date is compared as text, so Fecha_Inicio and Fecha_Fin must come in the same
             ' FechaInvertidaSsGg form. Both bounds are inclusive.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.FechaInvertidaSsGg), OperadoresFiltros.Mayor_Igual_que, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.FechaInvertidaSsGg), OperadoresFiltros.Menor_Igual_que, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             ' This matches the raw code (for example "AP"), while the output column shows the
             ' translated label.
-            .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual_que, New TValue(Me._Param.Estado))
+            .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
             ' These equalities act as joins, so a slip whose branch, warehouse or supplier row is
             ' missing is left out.
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual_que, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual_que, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual_que, New TField("A", "Bodega_Id"))
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual_que, New TField("A", "Prov_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
         End With
 
         ' This must select the same columns in the same order as vSentencia_Actual, since both are
@@ -98,18 +98,18 @@ Public Class TRepInv_BoletaLocalResumen
             .From(New TFrom("Sucursal", "B",TRUE))
             .From(New TFrom("Bodega", "C",TRUE))
             .From(New TFrom("Proveedor", "D",TRUE))
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual_que, New TValue(Me._Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Esta_Contenido, New TConjunto(Me._Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.FechaInvertidaSsGg), OperadoresFiltros.Mayor_Igual_que, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.FechaInvertidaSsGg), OperadoresFiltros.Menor_Igual_que, New TValue(Me._Param.Fecha_Fin))
-            .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual_que, New TValue(Me._Param.Estado))
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual_que, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual_que, New TField("A", "Suc_Id"))
-            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual_que, New TField("A", "Bodega_Id"))
-            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual_que, New TField("A", "Emp_Id"))
-            .Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual_que, New TField("A", "Prov_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+            .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("D", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
             ' Only this second statement carries an ordering.
             .OrdenBy("A", "Boleta_Id", TipoOrden.Descendente)
         End With

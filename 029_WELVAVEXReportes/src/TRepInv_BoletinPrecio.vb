@@ -19,22 +19,22 @@ Public Class TRepInv_BoletinPrecio
 
         ' Parameters are positional, so the order of these calls must follow the procedure's
         ' signature.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
         '@Sucursal List(Of Long)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
         '@Proveedor List(Of Long)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Proveedores), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Proveedores), TTipoParamSP.Input)
 
         '@Marca varchar(max)
-        _Store_Procedure.Param(New TValue(_Param.Valor_Minimo), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Valor_Minimo), TTipoParamSP.Input)
         '@NomPro varchar(max)
-        _Store_Procedure.Param(New TValue(_Param.Valor_Maximo), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Valor_Maximo), TTipoParamSP.Input)
         '@Cad
-        _Store_Procedure.Param(New TValue(_Param.Precios), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Precios), TTipoParamSP.Input)
         '@Fecha_Inicio DateTime
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
         '@Fecha_Fin
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
     End Sub
 
 

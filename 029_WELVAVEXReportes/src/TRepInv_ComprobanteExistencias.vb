@@ -28,7 +28,7 @@ Public Class TRepInv_ComprobanteExistencias
             .From(New TFrom("Articulo_x_Sucursal", "AXS", True))
             .From(New TFrom("Articulo_Info", "A", True))
             .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXB", "Suc_Id"))
@@ -38,9 +38,9 @@ Public Class TRepInv_ComprobanteExistencias
             .Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
-            .OrdenBy("AXB", "Suc_Id", TipoOrden.asc)
-            .OrdenBy("AXB", "Bodega_Id", TipoOrden.asc)
-            .OrdenBy("A", "Articulo_Nombre", TipoOrden.asc)
+            .OrdenBy("AXB", "Suc_Id", TipoOrden.Ascendente)
+            .OrdenBy("AXB", "Bodega_Id", TipoOrden.Ascendente)
+            .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
         End With
     End Sub
 

@@ -47,21 +47,21 @@ Public Class TRepInv_SaldosXCasa : Inherits TReporteBase
 
             .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             ' A warehouse must belong to both the requested company and one of the selected
             ' branches. A matching Bodega_Id from another branch is excluded.
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUC", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUC", "Suc_Id"))
 
-            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
+            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
 
             'Condiciones de Articulo
             If Not _Param.TodosArticulos Then
                 ' The article list is applied only when not all articles are requested. The join
                 ' conditions below still apply in both cases.
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
             ' Ties each article to its Casa within the same company. Only articles whose Casa is
             ' in _Param.Casas can appear.
@@ -84,11 +84,11 @@ Public Class TRepInv_SaldosXCasa : Inherits TReporteBase
                 Case 0
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 1
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 4
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
@@ -188,13 +188,13 @@ Public Class TRepInv_SaldosXCategoria : Inherits TReporteBase
             .From(New TFrom("Articulo_X_Sucursal", "AXS", True))
 
             .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             'Condiciones de Articulo
             If Not _Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
-            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUC", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUC", "Suc_Id"))
 
@@ -208,11 +208,11 @@ Public Class TRepInv_SaldosXCategoria : Inherits TReporteBase
                 Case 0
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 1
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 4
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
@@ -230,7 +230,7 @@ Public Class TRepInv_SaldosXCategoria : Inherits TReporteBase
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
 
-            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.In, New TConjunto(_Param.Categorias))
+            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             ' Ties each article to its category within the same company. Only articles whose
             ' category is in _Param.Categorias can appear.

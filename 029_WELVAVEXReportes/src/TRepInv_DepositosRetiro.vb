@@ -52,15 +52,15 @@ Public Class TRepInv_DepositosRetiro
             .From(New WELVAVEX.AccesoDatos.TFrom("Banco", "B", True))
 
             .Where(New WELVAVEX.AccesoDatos.TField("DE", "Emp_Id"), OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Param.Empresa))
-            .Where(New WELVAVEX.AccesoDatos.TField("DE", "Suc_Id"), OperadoresFiltros.In_, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
+            .Where(New WELVAVEX.AccesoDatos.TField("DE", "Suc_Id"), OperadoresFiltros.En, New WELVAVEX.AccesoDatos.TConjunto(_Param.Sucursales))
             ' Ids of zero or below are left out, here for deposits and further down for detail
             ' lines.
             .Where(New WELVAVEX.AccesoDatos.TField("DE", "Deposito_Id"), OperadoresFiltros.Mayor, New WELVAVEX.AccesoDatos.TValue(0))
 
             ' The bounds are formatted to the same eight-digit day text as the column. The
             ' comparison is therefore textual, inclusive at both ends and blind to time of day.
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("DE", "Deposito_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Mayor_o_Igual, New WELVAVEX.AccesoDatos.TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd")))
-            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("DE", "Deposito_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.Menor_o_Igual, New WELVAVEX.AccesoDatos.TValue(Format(_Param.Fecha_Fin, "yyyyMMdd")))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("DE", "Deposito_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MayorOIgual, New WELVAVEX.AccesoDatos.TValue(Format(_Param.Fecha_Inicio, "yyyyMMdd")))
+            .Where(New WELVAVEX.AccesoDatos.TDateTOString(New WELVAVEX.AccesoDatos.TField("DE", "Deposito_Fecha"), FormatoFechas.YYYYMMDD), OperadoresFiltros.MenorOIgual, New WELVAVEX.AccesoDatos.TValue(Format(_Param.Fecha_Fin, "yyyyMMdd")))
 
             ' Details are matched on the full key of company, branch and deposit id, so a deposit
             ' with no detail line drops out.

@@ -71,11 +71,11 @@ Public Class TRepInv_ExistenciasCategorias
 
       .Where(New TField("E", "Emp_id"), OperadoresFiltros.igual, New TValue(_Param.Empresa))
 
-      .Where(New TField("S", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+      .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-      .Where(New TField("AXB", "Bodega_ID"), OperadoresFiltros.IN, New TConjunto(_Param.Bodegas))
+      .Where(New TField("AXB", "Bodega_ID"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
 
-      .Where(New TField("C", "Categoria_ID"), OperadoresFiltros.IN, New TConjunto(_Param.Categorias))
+      .Where(New TField("C", "Categoria_ID"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
 
       .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("E", "Emp_ID"))
 
@@ -105,11 +105,11 @@ Public Class TRepInv_ExistenciasCategorias
         Case 0
           .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
         Case 1 'CANTIDAD EXISTENCIA X BODEGA  IGUAL O MAYOR A 0"
-          .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.IGUALoMAYOR, New TValue(0))
+          .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
         Case 2 'CANTIDAD EXISTENCIA X BODEGA MAYOR QUE 0"
           .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
         Case 3
-          .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorIGUAL, New TValue(0))
+          .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
         Case 4
           .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.igual, New TValue(0))
         Case 5
@@ -131,10 +131,10 @@ Public Class TRepInv_ExistenciasCategorias
       .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXS", "Articulo_Id"))
 
       ' Rows are sorted by name, not ID, from branch down to article.
-      .OrdenBy("S", "Suc_Nombre", TipoOrden.asc)
-      .OrdenBy("B", "Bodega_Nombre", TipoOrden.asc)
-      .OrdenBy("C", "Categoria_Nombre", TipoOrden.asc)
-      .OrdenBy("A", "Articulo_Nombre", TipoOrden.asc)
+      .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)
+      .OrdenBy("B", "Bodega_Nombre", TipoOrden.Ascendente)
+      .OrdenBy("C", "Categoria_Nombre", TipoOrden.Ascendente)
+      .OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
     End With
   End Sub
 

@@ -38,8 +38,8 @@ Public Class TRepInv_FactParaBoleta
             .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
             ' Factura_Fecha is turned into DD_MM_YYYY text before it is compared. Fecha_Fin is
             ' used as is, with no added day.
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Mayor_O_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.DD_MM_YYYY), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .OrdenBy("S", "Suc_Id")
 

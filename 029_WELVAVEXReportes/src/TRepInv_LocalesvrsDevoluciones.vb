@@ -17,11 +17,11 @@ Public Class TRepInv_LocalesvrsDevoluciones
         WITH Me._Store_Procedure
             .ResultData = True
             .SpName =  "Rep_Entradas_vrs_Devoluciones"
-            .Param(New TValue(Me._Param.Empresa), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Sucursal), TTipoParamSP.Entrada)
-            .Param(new TConjuntoString(Me._Param.Proveedores), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Fecha_Inicio), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Fecha_Fin), TTipoParamSP.Entrada)
+            .Param(New TValue(Me._Param.Empresa), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Sucursal), TTipoParamSP.Input)
+            .Param(new TConjuntoString(Me._Param.Proveedores), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Fecha_Fin), TTipoParamSP.Input)
         END With
 
     End Sub

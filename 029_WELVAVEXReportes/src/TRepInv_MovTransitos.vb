@@ -37,24 +37,24 @@ Public Class TRepInv_MovTransitos
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
 
-            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.In,
+            .Where(New TField("C", "Suc_Id"), OperadoresFiltros.En,
                    New TConjunto(Me._Param.Sucursales))
 
-            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.In,
+            .Where(New TField("C", "Bodega_Id"), OperadoresFiltros.En,
                    New TConjunto(Me._Param.Bodegas))
 
             ' Cola_Fecha is compared as a yyyyMMdd string, so the time of day is dropped. A row at
             ' 18:00 on Fecha_Fin still meets the upper bound.
             .Where(New TDateTOString(New TField("C", "Cola_Fecha"), FormatoFechas.yyyyMMdd),
-                   OperadoresFiltros.Mayorig, New TValue(Me._Param.Fecha_Inicio))
+                   OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
 
             .Where(New TDateTOString(New TField("C", "Cola_Fecha"), FormatoFechas.yyyyMMdd),
-                   OperadoresFiltros.Menorig, New TValue(Me._Param.Fecha_Fin))
+                   OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
 
             ' With no articles given, this filter is skipped and every article in the chosen
             ' branches and warehouses is listed.
             If Me._Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.In,
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En,
                    New TConjunto(Me._Param.Articulos))
             End If
 

@@ -22,12 +22,12 @@ Public Class TRepInv_MovimientoInventarioEstado
         Dim Q2 As New TQuery(_Transaccion.Conexion)
         ' Join_Bodega and Join_Sucursal are shared by Q and Q2, and their conditions refer to
         ' alias E. Both queries must therefore keep the header table under alias E.
-        Dim Join_Bodega As New TJoin(TTipoJoin.Generica, "Bodega", "BD", True)
+        Dim Join_Bodega As New TJoin(TTipoJoin.Inner, "Bodega", "BD", True)
         Join_Bodega.Where(New TField("BD", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
         Join_Bodega.Where(New TField("BD", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Destino"))
         Join_Bodega.Where(New TField("BD", "Bodega_Id"), OperadoresFiltros.Igual, New TField("E", "Bodega_Destino"))
 
-        Dim Join_Sucursal As New TJoin(TTipoJoin.Generica, "Sucursal", "SD", True)
+        Dim Join_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "SD", True)
         Join_Sucursal.Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
         Join_Sucursal.Where(New TField("SD", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Destino"))
 
@@ -35,7 +35,7 @@ Public Class TRepInv_MovimientoInventarioEstado
         ' type uses it as is. For example, 5 units at 10 give -50 in Detalle_Costo_Bruto for a
         ' return and 50 otherwise.
         Dim TC As New TCase(New TField("T", "Tipo_Tipo_Movimiento"), New TField("D", "Detalle_Costo_Unitario"), "Detalle_Costo_Unitario")
-        TC.AddWhen(New TValue(Tipo_Mov_Clasificacion.Devolucion), New TExpOperation(New TField("D", "Detalle_Costo_Unitario"), OperacionExp.Multiplicacion, New TValue(-1)))
+        TC.AddWhen(New TValue(Tipo_Mov_Clasificacion.Devolucion), New TExpOperation(New TField("D", "Detalle_Costo_Unitario"), OperacionExp.Mult, New TValue(-1)))
 
 
         With Q
@@ -45,7 +45,7 @@ Public Class TRepInv_MovimientoInventarioEstado
             .Selected(New TField("BO", "Bodega_ID", "Bodega_ID"))
             .Selected(New TField("BO", "Bodega_Nombre", "Bodega_Nombre"))
             .Selected(New TSum(New TField("D", "Detalle_Costo_Unitario"), "Detalle_Costo_Unitario"))
-            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicacion, TC), "Detalle_Costo_Bruto"))
+            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, TC), "Detalle_Costo_Bruto"))
             .Selected(New TSum(New TField("D", "Detalle_Cantidad"), "Detalle_Cantidad"))
             .Selected(New TField("E", "Mov_Fecha", "Mov_Fecha"))
             .Selected(New TField("E", "Mov_Estado", "Mov_Estado"))
@@ -75,16 +75,16 @@ Public Class TRepInv_MovimientoInventarioEstado
             ' Mov_Fecha_Aplicado, and AN on Mov_Fecha_Anulado. Any other status gets no date
             ' filter at all, only the status match below.
             If _Param.Estado.ToUpper = "GU" Then
-                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The upper bound is the day after Fecha_Fin and is exclusive, so movements timed
                 ' at any hour of the last day are included.
-                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Dia, ""))
+                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             ElseIf _Param.Estado.ToUpper = "AP" Or _Param.Estado.ToUpper = "RE" Then
-                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Dia, ""))
+                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             ElseIf _Param.Estado.ToUpper = "AN" Then
-                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Dia, ""))
+                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             End If
             ' Choosing either AP or RE matches headers in both states.
             If _Param.Estado.ToUpper = "AP" Or _Param.Estado.ToUpper = "RE" Then
@@ -135,7 +135,7 @@ Public Class TRepInv_MovimientoInventarioEstado
             .Selected(New TField("B", "Bodega_ID", "Bodega_ID"))
             .Selected(New TField("B", "Bodega_Nombre", "Bodega_Nombre"))
             .Selected(New TSum(New TField("D", "Detalle_Costo_Unitario"), "Detalle_Costo_Unitario"))
-            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicacion, New TField("D", "Detalle_Costo_Unitario")), "Detalle_Costo_Bruto"))
+            .Selected(New TSum(New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TField("D", "Detalle_Costo_Unitario")), "Detalle_Costo_Bruto"))
             .Selected(New TSum(New TField("D", "Detalle_Cantidad"), "Detalle_Cantidad"))
             ' The received date is aliased Mov_Fecha so that Q2's columns line up with Q's in the
             ' union. The order and aliases of the selected columns must stay the same in both
@@ -163,8 +163,8 @@ Public Class TRepInv_MovimientoInventarioEstado
             ' Q2 picks movements by destination branch. The branch and warehouse it shows are
             ' still the header's own, because S and B are joined on E.Suc_ID.
             .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.EN, New TConjunto(_Param.Sucursales))
-            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Dia, ""))
+            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue("'RE'"))
             If _Param.TiposMovimientos <> "" Then 'Filtro de TiposMovimientos
                 .Where(New TField("E", "Tipo_ID"), OperadoresFiltros.EN, New TConjunto(_Param.TiposMovimientos))

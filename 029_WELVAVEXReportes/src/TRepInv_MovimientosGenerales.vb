@@ -26,7 +26,7 @@ Public Class TRepInv_MovimientosGenerales
         ' example, an outflow of 5 units reports -5, so summing a warehouse's rows gives its
         ' net change.
         Dim _CaseCantidad As New TCase(New TField("T", "Tipo_Tipo_Movimiento"), New TField("D", "Detalle_Cantidad"), "Detalle_Cantidad")
-        _CaseCantidad.AddWhen(New TValue(Tipo_Mov_Clasificacion.Egreso), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Multiplicar, New TValue(-1)))
+        _CaseCantidad.AddWhen(New TValue(Tipo_Mov_Clasificacion.Egreso), New TExpOperation(New TField("D", "Detalle_Cantidad"), OperacionExp.Mult, New TValue(-1)))
 
         'Query interno
         With _Query1
@@ -83,13 +83,13 @@ Public Class TRepInv_MovimientosGenerales
                 .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The bound is set one day past Fecha_Fin, so that movements stamped with a
                 ' time on the last day can still fall in range.
-                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             ElseIf (_Param.Estado.ToUpper = "AP") Then
                 .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha_Aplicado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             ElseIf (_Param.Estado.ToUpper = "AN") Then
                 .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+                .Where(New TField("E", "Mov_Fecha_Anulado"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
             End If
 
 
@@ -174,7 +174,7 @@ Public Class TRepInv_MovimientosGenerales
 
 
             .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.Day, ""))
+            .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TDateADD(New TValue(_Param.Fecha_Fin), New TValue(1), PartOfDate.DD, ""))
 
             If _Param.TodosArticulos = False Then .Where(New TField("D", "Articulo_ID"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 

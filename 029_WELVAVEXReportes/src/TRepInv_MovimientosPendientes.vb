@@ -45,13 +45,13 @@ Public Class TRepInv_MovimientosPendientes : Inherits TReporteBase
             .Where(New TField("EM", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' The branch list filters only the origin branch; a destination outside the list still
             ' appears.
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.[In], New TConjunto(_Param.Sucursales))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
             .Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
             ' Only transfer movement types are kept.
             .Where(New TField("T", "Tipo_Tipo_Movimiento"), OperadoresFiltros.Igual, New TValue(Tipo_Mov_Clasificacion.Traslado))
-            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.dd_MM_yyyy), OperadoresFiltros.Mayor_o_Igual_que, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.dd_MM_yyyy), OperadoresFiltros.Menor_o_Igual_que, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
             ' Every join also matches Emp_ID, because branch and type IDs are only unique within a
             ' company; without it, rows would repeat across companies.

@@ -92,24 +92,24 @@ Public Class TRepInv_OrdenExteriorDetalle
 
         ' With an empty branch list, only the single branch in _Param.Sucursal is reported.
         If _Param.Sucursales <> "" Then
-            _Query.Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            _Query.Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
         Else
-            _Query.Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.In, New TValue(_Param.Sucursal))
+            _Query.Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.En, New TValue(_Param.Sucursal))
         End If
 
         _Query.Where(New TField("OrdExtDet", "Suc_Id"), OperadoresFiltros.Igual, New TField("OrdExt", "Suc_Id"))
-        _Query.Where(New TField("OrdExtDet", "Orden_Id"), OperadoresFiltros.In, New TField("OrdExt", "Orden_Id"))
+        _Query.Where(New TField("OrdExtDet", "Orden_Id"), OperadoresFiltros.En, New TField("OrdExt", "Orden_Id"))
 
 
         ' This filter works on line items, so an order still appears but shows only its lines for
         ' the chosen items.
         If Not _Param.TodosArticulos Then
             'filtar por Articulos
-            _Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+            _Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
         End If
 
-        _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TField("OrdExt", "Emp_Id"))
-        _Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TField("OrdExtDet", "Articulo_Id"))
+        _Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TField("OrdExt", "Emp_Id"))
+        _Query.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TField("OrdExtDet", "Articulo_Id"))
 
         _Query.Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("OrdExt", "Emp_ID"))
         _Query.Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("OrdExt", "Emp_ID"))
@@ -148,21 +148,21 @@ Public Class TRepInv_OrdenExteriorDetalle
             Case "RE"
                 ' Both bounds are inclusive and compare the date without its time part, so an
                 ' order applied at any hour of Fecha_Fin is still included.
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.FechaSola), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.FechaSola), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             Case "GU"
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.FechaSola), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.FechaSola), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             Case "AP", "TE"
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.FechaSola), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.FechaSola), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             Case "AN"
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.FechaSola), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.FechaSola), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             Case "AF"
                 ' Orden_Fecha_Fiscal is only filtered on here and is not in the selected columns.
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.FechaSola), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.FechaSola), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                _Query.Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             Case Else
 
         End Select

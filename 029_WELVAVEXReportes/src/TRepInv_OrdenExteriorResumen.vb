@@ -65,9 +65,9 @@ Public Class TRepInv_OrdenExteriorResumen
             ' An empty Sucursales list falls back to the single Sucursal, still through the In
             ' operator.
             If _Param.Sucursales <> "" Then
-                .Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             Else
-                .Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.In, New TValue(_Param.Sucursal))
+                .Where(New TField("OrdExt", "Suc_Id"), OperadoresFiltros.En, New TValue(_Param.Sucursal))
             End If
             ' Every lookup table is matched to the order by equality conditions here, mostly on
             ' Emp_ID plus its own key.
@@ -105,20 +105,20 @@ Public Class TRepInv_OrdenExteriorResumen
                     ' The date is turned into YYYY_MM_DD text and compared as text, so
                     ' Fecha_Inicio and Fecha_Fin must use the same format. The time part is
                     ' dropped, so an order from late on the end day still matches.
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "GU"
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AP", "TE"
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AN"
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AF"
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYY_MM_DD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdExt", "Orden_Fecha_Fiscal"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             End Select
             ' Rows sort by branch name, not branch id, and then by order number.
             .OrdenBy("S", "Suc_Nombre", TipoOrden.Ascendente)

@@ -60,21 +60,21 @@ Public Class TRepInv_OrdenLocalDetalle
             .From(New TFrom("Articulo_Info", "A", True))
 
             .Where(New TField("OrdLoc", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("OrdLoc", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("OrdLoc", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Lines are tied to their header by company, branch and order number.
             .Where(New TField("OrdLocDet", "Emp_Id"), OperadoresFiltros.Igual, New TField("OrdLoc", "Emp_Id"))
-            .Where(New TField("OrdLocDet", "Suc_Id"), OperadoresFiltros.In, New TField("OrdLoc", "Suc_Id"))
-            .Where(New TField("OrdLocDet", "Orden_Id"), OperadoresFiltros.In, New TField("OrdLoc", "Orden_Id"))
+            .Where(New TField("OrdLocDet", "Suc_Id"), OperadoresFiltros.En, New TField("OrdLoc", "Suc_Id"))
+            .Where(New TField("OrdLocDet", "Orden_Id"), OperadoresFiltros.En, New TField("OrdLoc", "Orden_Id"))
 
             If Not _Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Article info is matched per company, so each line pairs with that company's article
             ' record.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In, New TField("OrdLocDet", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TField("OrdLocDet", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TField("OrdLocDet", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TField("OrdLocDet", "Articulo_Id"))
 
             .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("OrdLoc", "Emp_ID"))
             .Where(New TField("S", "Suc_ID"), OperadoresFiltros.Igual, New TField("OrdLoc", "Suc_ID"))
@@ -88,17 +88,17 @@ Public Class TRepInv_OrdenLocalDetalle
             .Where(New TField("OrdLoc", "Orden_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
             Select Case _Param.Estado.ToUpper()
                 Case "RE"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "GU"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AP"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AN"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             End Select
 
             ' Only branch name and order number set the row order, so the lines within one order

@@ -39,7 +39,7 @@ Public Class TRepInv_OrdenLocalResumen
 
             ' Only the chosen company and the branches listed in Sucursales are read.
             .Where(New TField("OrdLoc", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("OrdLoc", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("OrdLoc", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Branch and supplier are matched on both company and key, so an order whose branch or
             ' supplier is not found for that company is left out.
@@ -58,17 +58,17 @@ Public Class TRepInv_OrdenLocalResumen
                 Case "RE"
                     ' Both bounds are inclusive and are compared against the date rendered as text
                     ' in FechaSQL format, so Fecha_Inicio and Fecha_Fin must use that same format.
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "GU"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AP"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AN"
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.FechaSQL), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.FechaSQL), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("OrdLoc", "Orden_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             End Select
 
             ' Rows are sorted by branch name, not Suc_Id, so branches that share a name are

@@ -11,7 +11,7 @@ Public Class TRepInv_PedidoDetalle
     Protected Overrides Sub Generar_Query()
         ' Line total is net cost times quantity, for example 2.50 * 4 = 10.00. It is computed
         ' in the query rather than read from a stored column.
-        Dim Detalle_Total As New TExpOperation(New TField("PedDet", "Detalle_Costo_Neto", "Detalle_Costo_Neto"), OperacionExp.Multiplicacion, New TField("PedDet", "Detalle_Cantidad", "Detalle_Cantidad"), "Detalle_Total")
+        Dim Detalle_Total As New TExpOperation(New TField("PedDet", "Detalle_Costo_Neto", "Detalle_Costo_Neto"), OperacionExp.Mult, New TField("PedDet", "Detalle_Cantidad", "Detalle_Cantidad"), "Detalle_Total")
         With _Query
             .Selected(New TField("PED", "Suc_Id", "Suc_Id"))
             .Selected(New TField("S", "Suc_Nombre", "Suc_Nombre"))
@@ -53,13 +53,13 @@ Public Class TRepInv_PedidoDetalle
             .Where(New TField("PED", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' An empty branch list falls back to the single branch in Sucursal.
             If _Param.Sucursales <> "" Then
-                .Where(New TField("PED", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Sucursales))
+                .Where(New TField("PED", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             Else
-                .Where(New TField("PED", "Suc_Id"), OperadoresFiltros.In_, New TValue(_Param.Sucursal))
+                .Where(New TField("PED", "Suc_Id"), OperadoresFiltros.En, New TValue(_Param.Sucursal))
             End If
             .Where(New TField("PedDet", "Emp_Id"), OperadoresFiltros.Igual, New TField("PED", "Emp_Id"))
-            .Where(New TField("PedDet", "Suc_Id"), OperadoresFiltros.In_, New TField("PED", "Suc_Id"))
-            .Where(New TField("PedDet", "Pedido_Id"), OperadoresFiltros.In_, New TField("PED", "Pedido_Id"))
+            .Where(New TField("PedDet", "Suc_Id"), OperadoresFiltros.En, New TField("PED", "Suc_Id"))
+            .Where(New TField("PedDet", "Pedido_Id"), OperadoresFiltros.En, New TField("PED", "Pedido_Id"))
             .Where(New TField("S", "Emp_ID"), OperadoresFiltros.Igual, New TField("PED", "Emp_ID"))
             .Where(New TField("S", "Suc_ID"), OperadoresFiltros.Igual, New TField("PED", "Suc_ID"))
 
@@ -69,7 +69,7 @@ Public Class TRepInv_PedidoDetalle
             ' AP also matches PR orders, so the AP report covers both states. Every other
             ' status matches only itself.
             If _Param.Estado.ToUpper() = "AP" Then
-                .Where(New TField("PED", "Pedido_Estado"), OperadoresFiltros.In_, New TConjunto("'AP','PR'"))
+                .Where(New TField("PED", "Pedido_Estado"), OperadoresFiltros.En, New TConjunto("'AP','PR'"))
             Else
                 .Where(New TField("PED", "Pedido_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
             End If
@@ -84,10 +84,10 @@ Public Class TRepInv_PedidoDetalle
             ' Articulos holds Articulo_Id values, while the report shows
             ' Articulo_Codigo_Principal under the name Articulo_Id.
             If _Param.TodosArticulos = False Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.In_, New TField("PED", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In_, New TField("PedDet", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.En, New TField("PED", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TField("PedDet", "Articulo_Id"))
 
             ' The date range applies to the date that fits the status: creation for GU,
             ' cancellation for AN, and the apply date for RE, AP and PR. Any other status gets
@@ -96,20 +96,20 @@ Public Class TRepInv_PedidoDetalle
                 Case "RE"
                     ' Dates are compared as Ymd strings, so Fecha_Inicio and Fecha_Fin must
                     ' use the same format. Both the start and the end are inclusive.
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "GU"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AP"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AN"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "PR"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Mayor_Igual_Que, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.Ymd), OperadoresFiltros.Menor_Igual_Que, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             End Select
             ' Rows are ordered by branch name, not branch id.
             .OrdenBy("S", "Suc_Nombre")

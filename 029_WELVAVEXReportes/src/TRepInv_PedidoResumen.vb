@@ -86,20 +86,20 @@ Public Class TRepInv_PedidoResumen
             ' Fecha_Fin must use that format to sort correctly.
             Select Case _Param.Estado.ToUpper
                 Case "RE"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "GU"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AP"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "AN"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Anula"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
                 Case "PR"
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+                    .Where(New TDateTOString(New TField("PED", "Pedido_Fecha_Aplica"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             End Select
 
             ' ---------------------------------------------------------------------------------

@@ -48,8 +48,8 @@ Public Class TRepInv_PedidosEspEstados
             .Where(New TField("PED_ENC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("PED_ENC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Customer range is inclusive at both ends.
-            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MenorIgual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
             ' Matching is exact and case-sensitive. Any code other than "PE" or "VE" adds no
             ' due-date filter.
@@ -57,7 +57,7 @@ Public Class TRepInv_PedidosEspEstados
                 Case "PE" ' pedidos con vencimiento desde hoy
                     ' Today is taken at midnight from the local clock. PE keeps orders due today
                     ' or later, and VE keeps orders due strictly before today.
-                    .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.MayorIgual, New TValue(New Date(Now.Year, Now.Month, Now.Day)))
+                    .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.MayorOIgual, New TValue(New Date(Now.Year, Now.Month, Now.Day)))
                 Case "VE" ' pedidos con vencimiento anterior a hoy
                     .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.Menor, New TValue(New Date(Now.Year, Now.Month, Now.Day)))
             End Select
@@ -68,8 +68,8 @@ Public Class TRepInv_PedidosEspEstados
             .Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("PED_ENC", "Cliente_Id"))
 
             '...filtro de fecha
-            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' ---------------------------------------------------------------------------------
             '                   ORDENAMIENTO DEL RESULTADO DE LA CONSULTA ( ORDER BY )

@@ -37,11 +37,11 @@ Public Class TRepInv_PedidosEspEstadosDE
 
             ' se arma el filtro 
             .Where(New TField("PED_ENC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("PED_ENC", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("PED_ENC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Minimum and maximum bound Cliente_Id with both ends inclusive, so setting them equal
             ' selects a single client.
-            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.Menor_Igual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("PED_ENC", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
             ' "PE" keeps orders due today or later, and "VE" keeps orders due before today. Any
             ' other status adds no due-date filter, so both groups come back.
@@ -49,7 +49,7 @@ Public Class TRepInv_PedidosEspEstadosDE
                 Case "PE"
                     ' The date is built from year, month and day only, which makes it midnight
                     ' today. An order due at 10:00 today still counts as pending.
-                    .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.Mayor_Igual, New TValue(New DateTime(Now.Year, Now.Month, Now.Day)))
+                    .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.MayorOIgual, New TValue(New DateTime(Now.Year, Now.Month, Now.Day)))
                 Case "VE"
                     .Where(New TField("PED_ENC", "Pedido_Fecha_Vencimiento"), OperadoresFiltros.Menor, New TValue(New DateTime(Now.Year, Now.Month, Now.Day)))
             End Select
@@ -67,8 +67,8 @@ Public Class TRepInv_PedidosEspEstadosDE
 
             ' The creation date is turned into ANSI-formatted text before comparing. Fecha_Inicio
             ' and Fecha_Fin must be text in that same format, and both ends are inclusive.
-            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.ANSI), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.ANSI), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("PED_ENC", "Pedido_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             'Ordenamiento del query
             .OrdenBy("S", "Suc_Nombre")

@@ -24,11 +24,11 @@ Public Class TRepInv_PedidosEspXProveedor
         '3) Conjunto Proveedores
         '4) Fecha Inicio
         '5) Fecha Fin
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.In)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
         ' Suppliers go as one string set, not as separate parameters.
-        _Store_Procedure.Param(New TConjuntoString(_Param.Proveedores), TTipoParamSP.In)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.In)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.In)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Proveedores), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
 
     End Sub
 

@@ -64,64 +64,64 @@ ByVal pParamRep As TParamRep _
                 New TFrom("Proveedor", "P", True) _
                 )
             .Where( _
-                New TField("A", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TValue(_Param.Empresa) _
                 )
             .Where( _
-                New TField("A", "Suc_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("A", "Suc_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Sucursales) _
                 )
             ' The supplier filter applies to the article–supplier link; stock itself is not per
             ' supplier.
             .Where( _
-                New TField("E", "Prov_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Prov_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Proveedores) _
                 )
             ' Bodegas restricts warehouses, together with the Sucursales filter on the same rows.
             .Where( _
-                New TField("A", "Bodega_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("A", "Bodega_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Bodegas) _
                 )
             .Where( _
-                New TField("A", "Emp_ID"), OperadoresFiltros.oigual, _
+                New TField("A", "Emp_ID"), OperadoresFiltros.Igual, _
                 New TField("B", "Emp_ID") _
                 )
             .Where( _
-                New TField("A", "Articulo_id"), OperadoresFiltros.oigual, _
+                New TField("A", "Articulo_id"), OperadoresFiltros.Igual, _
                 New TField("B", "Articulo_Id") _
                 )
             .Where( _
-                New TField("A", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TField("C", "Emp_Id") _
                 )
             ' A warehouse is matched by company, branch and warehouse id together.
             .Where( _
-                New TField("A", "Suc_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Suc_Id"), OperadoresFiltros.Igual, _
                 New TField("C", "Suc_Id") _
                 )
             .Where( _
-                New TField("A", "Bodega_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, _
                 New TField("C", "Bodega_Id") _
                 )
             .Where( _
-                New TField("A", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TField("E", "Emp_Id") _
                 )
             .Where( _
-                New TField("A", "Articulo_Id"), OperadoresFiltros.oigual, _
+                New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, _
                 New TField("E", "Articulo_Id") _
                 )
             .Where( _
-                New TField("E", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("E", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TField("P", "Emp_Id") _
             )
             .Where( _
-                New TField("E", "Prov_Id"), OperadoresFiltros.oigual, _
+                New TField("E", "Prov_Id"), OperadoresFiltros.Igual, _
                 New TField("P", "Prov_Id") _
                 )
             ' Only zero stock is excluded, so negative stock still appears.
             .Where( _
-                   New TField("A", "AxB_Existencia"), OperadoresFiltros.odiferente_De, _
+                   New TField("A", "AxB_Existencia"), OperadoresFiltros.Diferente, _
                    New TValue(0) _
                    )
         End With

@@ -14,7 +14,7 @@ Public Class TRepInv_Reclamos
     End Sub
     '------------------------------------------------------------------------------
     Protected Overrides Sub Generar_Query()
-        Dim _Query_Creado_Por As New TConcat(New TCast(New TField("IR", "Usuario_Crea"), TypeField.TfString), New TField("SU", "Usuario_Nombre"), "Creado_por", " - ")
+        Dim _Query_Creado_Por As New TConcat(New TCast(New TField("IR", "Usuario_Crea"), TypeField.Varchar), New TField("SU", "Usuario_Nombre"), "Creado_por", " - ")
         Dim _Query_Tipo_Reclamo As New TCase(New TField("", ""), New TValue("Recibido"), "Tipo_Reclamo")
         With _Query_Tipo_Reclamo
             ' A claim is "Enviado" when its origin is one of the chosen branches, otherwise
@@ -58,27 +58,27 @@ Public Class TRepInv_Reclamos
             .AddWhen(New TValue(0), New TValue(""))
         End With
 
-        Dim _Query_Cantidad_Costo_Total As New TExpOperation(New TField("IR", "Costo_Unitario"), OperacionExp.Mul, New TField("IR", "Cantidad_Reclamo"), "Costo_Total")
-        Dim _Query_Cantidad_Precio_Total As New TExpOperation(New TField("IR", "Precio_Unitario"), OperacionExp.Mul, New TField("IR", "Cantidad_Reclamo"), "Precio_Total")
+        Dim _Query_Cantidad_Costo_Total As New TExpOperation(New TField("IR", "Costo_Unitario"), OperacionExp.Mult, New TField("IR", "Cantidad_Reclamo"), "Costo_Total")
+        Dim _Query_Cantidad_Precio_Total As New TExpOperation(New TField("IR", "Precio_Unitario"), OperacionExp.Mult, New TField("IR", "Cantidad_Reclamo"), "Precio_Total")
 
-        Dim _Join_Articulo As New TJoin(TTipoJoin.JOIN_INNER, "Articulo", "A", True)
+        Dim _Join_Articulo As New TJoin(TTipoJoin.Inner, "Articulo", "A", True)
         With _Join_Articulo
             .Where(New TField("IR", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("IR", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
         End With
 
-        Dim _Join_Usuario As New TJoin(TTipoJoin.JOIN_INNER, "Seg_Usuario", "SU", True)
+        Dim _Join_Usuario As New TJoin(TTipoJoin.Inner, "Seg_Usuario", "SU", True)
         With _Join_Usuario
             .Where(New TField("IR", "Usuario_Crea"), OperadoresFiltros.Igual, New TField("SU", "Usuario_Id"))
         End With
 
-        Dim _Join_Sucursal As New TJoin(TTipoJoin.JOIN_INNER, "Sucursal", "S", True)
+        Dim _Join_Sucursal As New TJoin(TTipoJoin.Inner, "Sucursal", "S", True)
         With _Join_Sucursal
             .Where(New TField("IR", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("IR", "Suc_Id_Origen"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
         End With
 
-        Dim _Join_Sucursal_Aux As New TJoin(TTipoJoin.JOIN_INNER, "Sucursal", "SAux", True)
+        Dim _Join_Sucursal_Aux As New TJoin(TTipoJoin.Inner, "Sucursal", "SAux", True)
         With _Join_Sucursal_Aux
             .Where(New TField("IR", "Emp_Id"), OperadoresFiltros.Igual, New TField("SAux", "Emp_Id"))
             .Where(New TField("IR", "Suc_Id_Destino"), OperadoresFiltros.Igual, New TField("SAux", "Suc_Id"))
@@ -86,12 +86,12 @@ Public Class TRepInv_Reclamos
 
         ' This is the only LEFT join, so claims with no solver still appear. The other joins are
         ' inner, so a claim missing its article, creator, either branch or motive is left out.
-        Dim _Join_Usuario_Soluciona As New TJoin(TTipoJoin.JOIN_LEFT, "Seg_Usuario", "SUAux", True)
+        Dim _Join_Usuario_Soluciona As New TJoin(TTipoJoin.Left, "Seg_Usuario", "SUAux", True)
         With _Join_Usuario_Soluciona
             .Where(New TField("IR", "Usuario_Soluciona"), OperadoresFiltros.Igual, New TField("SUAux", "Usuario_Id"))
         End With
 
-        Dim _Join_Motivo As New TJoin(TTipoJoin.JOIN_INNER, "Motivo_Reclamo", "M", True)
+        Dim _Join_Motivo As New TJoin(TTipoJoin.Inner, "Motivo_Reclamo", "M", True)
         With _Join_Motivo
             .Where(New TField("IR", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
             .Where(New TField("IR", "Motivo_Id"), OperadoresFiltros.Igual, New TField("M", "Motivo_Id"))
@@ -148,11 +148,11 @@ Public Class TRepInv_Reclamos
             ' Enviado 0 filters by origin branch and 1 by destination branch. Any other value
             ' applies no branch filter.
             If _Param.Enviado = 0 Then
-                .Where(New TField("IR", "Suc_Id_Origen"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("IR", "Suc_Id_Origen"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ElseIf _Param.Enviado = 1 Then
-                .Where(New TField("IR", "Suc_Id_Destino"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("IR", "Suc_Id_Destino"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             End If
-            .Where(New TField("IR", "Fecha"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("IR", "Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' The end date is moved one day forward and compared with "less than" so the whole
             ' last day is included even when Fecha has a time part. With Fecha_Fin 15/03, rows
             ' before 16/03 00:00 qualify.
@@ -164,15 +164,15 @@ Public Class TRepInv_Reclamos
             Else
                 If _Param.Enviado = 1 Then
                     ' The quote-comma pairs inside the single string separate the codes.
-                    .Where(New TField("IR", "Estado"), OperadoresFiltros.In, New TConjuntoString("AP','RE"))
+                    .Where(New TField("IR", "Estado"), OperadoresFiltros.En, New TConjuntoString("AP','RE"))
                 Else
-                    .Where(New TField("IR", "Estado"), OperadoresFiltros.In, New TConjuntoString("GU','AP','RE','AN"))
+                    .Where(New TField("IR", "Estado"), OperadoresFiltros.En, New TConjuntoString("GU','AP','RE','AN"))
                 End If
             End If
 
-            .OrdenBy(New TField("IR", "Suc_Id_Origen"), TipoOrden.Asc)
-            .OrdenBy(New TField("IR", "Suc_Id_Destino"), TipoOrden.Asc)
-            .OrdenBy(New TField("IR", "No_Reclamo"), TipoOrden.Asc)
+            .OrdenBy(New TField("IR", "Suc_Id_Origen"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("IR", "Suc_Id_Destino"), TipoOrden.Ascendente)
+            .OrdenBy(New TField("IR", "No_Reclamo"), TipoOrden.Ascendente)
         End With
     End Sub
     '------------------------------------------------------------------------------

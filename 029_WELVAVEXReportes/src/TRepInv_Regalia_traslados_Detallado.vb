@@ -35,12 +35,12 @@ Public Class TRepInv_Regalia_Traslados_Detallado
 
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The date is turned into yyyyMMdd text and compared as text, so Fecha_Inicio and
             ' Fecha_Fin must use that same eight-digit, zero-padded form. Both ends are
             ' included.
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             'Traslados de regalia
             .Where(New TField("A", "Mov_Id"), OperadoresFiltros.Mayor, New TValue(0))
@@ -54,12 +54,12 @@ Public Class TRepInv_Regalia_Traslados_Detallado
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             ' The brand filter uses the article's Casa_Id, not a value on the header.
-            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
+            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             ' An empty article list means no article filter is applied.
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -125,11 +125,11 @@ Public Class TRepInv_Regalia_Traslados_Resumido
             .From(New TFrom("Casa", "E", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The date rule from the detailed report applies: yyyyMMdd text on both sides,
             ' with both ends included.
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MayorIgualQue, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.MenorIgualQue, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Regalia_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             'Traslados de regalia
             .Where(New TField("A", "Mov_Id"), OperadoresFiltros.Mayor, New TValue(0))
@@ -142,11 +142,11 @@ Public Class TRepInv_Regalia_Traslados_Resumido
             .Where(New TField("B", "Regalia_Id"), OperadoresFiltros.Igual, New TField("A", "Regalia_Id"))
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
+            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             If _Param.Articulos <> "" Then
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))

@@ -42,7 +42,7 @@ Public Class TRepInv_Regalias_Pendientes
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(8))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("A", "Preventa_Tipo"), OperadoresFiltros.Igual, New TValue(1))
 
             ' Detail lines match on company, branch and pre-sale id together.
@@ -53,7 +53,7 @@ Public Class TRepInv_Regalias_Pendientes
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             ' The brand filter applies per detail line, so a pre-sale can show only some of its
             ' lines.
-            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.In, New TConjunto(_Param.Casas))
+            .Where(New TField("C", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
             .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -66,9 +66,9 @@ Public Class TRepInv_Regalias_Pendientes
             .Where(New TField("F", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("A", "Vendedor_Id"))
 
             ' The order follows branch, then brand, then pre-sale.
-            .OrdenBy("A", "Suc_Id", TipoOrden.Asc)
-            .OrdenBy("C", "Casa_Id", TipoOrden.Asc)
-            .OrdenBy("A", "Preventa_Id", TipoOrden.Asc)
+            .OrdenBy("A", "Suc_Id", TipoOrden.Ascendente)
+            .OrdenBy("C", "Casa_Id", TipoOrden.Ascendente)
+            .OrdenBy("A", "Preventa_Id", TipoOrden.Ascendente)
         End With
     End Sub
     '------------------------------------------------------------------------------

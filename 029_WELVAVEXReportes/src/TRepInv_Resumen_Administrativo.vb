@@ -18,10 +18,10 @@ Public Class TRepInv_Resumen_Administrativo
         WITH Me._Store_Procedure
             .ResultData = True
             .SpName =  "Rep_Resumen_Administrativo"
-            .Param(New TValue(Me._Param.Empresa), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Sucursal), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Fecha_Inicio), TTipoParamSP.Entrada)
-            .Param(New TValue(Me._Param.Usuario), TTipoParamSP.Entrada)
+            .Param(New TValue(Me._Param.Empresa), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Sucursal), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(Me._Param.Usuario), TTipoParamSP.Input)
         END With
 
     End Sub

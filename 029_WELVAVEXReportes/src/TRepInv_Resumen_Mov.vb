@@ -44,7 +44,7 @@ Public Class TRepInv_Resumen_Mov
             .Where(New TField("M", "Emp_Id"), OperadoresFiltros.Igual,
                        New TValue(Me._Param.Empresa))
 
-            .Where(New TField("M", "Suc_Id"), OperadoresFiltros.In,
+            .Where(New TField("M", "Suc_Id"), OperadoresFiltros.En,
                       New TConjunto(Me._Param.Sucursales))
 
             ' Movements with a zero warehouse or a zero movement id are excluded.
@@ -53,9 +53,9 @@ Public Class TRepInv_Resumen_Mov
 
             ' The applied date is compared as a yyyyMMdd string, so the time of day is dropped and
             ' the whole Fecha_Fin day is included.
-            .Where(New TDateTOString(New TField("M", "Mov_Fecha_Aplicado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayorig, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("M", "Mov_Fecha_Aplicado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
 
-            .Where(New TDateTOString(New TField("M", "Mov_Fecha_Aplicado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menorig, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("M", "Mov_Fecha_Aplicado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
 
 
             ' These are inner joins, so a movement with no matching branch or movement type is

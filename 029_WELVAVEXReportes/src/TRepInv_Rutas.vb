@@ -37,22 +37,22 @@ Public Class TRepInv_Rutas
 
 			' Each table is limited to the company on its own, because the joins below match route
 			' and customer ids without Emp_Id.
-			.Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-			.Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-			.Where(New TField("C", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-			.Where(New TField("E", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
+			.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+			.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+			.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+			.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-			.Where(New TField("A", "Ruta_id"), OperadoresFiltros._Igual, New TField("B", "Ruta_id"))
-			.Where(New TField("B", "Cliente_id"), OperadoresFiltros._Igual, New TField("C", "Cliente_id"))
+			.Where(New TField("A", "Ruta_id"), OperadoresFiltros.Igual, New TField("B", "Ruta_id"))
+			.Where(New TField("B", "Cliente_id"), OperadoresFiltros.Igual, New TField("C", "Cliente_id"))
 
 
 
 			' Any other Estado value adds no filter, so active and inactive routes both appear.
 			Select Case _Param.Estado
 				Case "Activa"
-					.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros._Igual, New TValue(1))
+					.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros.Igual, New TValue(1))
 				Case "Inactiva"
-					.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros._Igual, New TValue(0))
+					.Where(New TField("A", "Ruta_Estado"), OperadoresFiltros.Igual, New TValue(0))
 			End Select
 
 			' Sorting by route and then Ruta_Orden lists each route's customers in visiting order.

@@ -40,12 +40,12 @@ Public Class TRepInv_LocalizacionDeArticulos
 
             'Where-----------------------------------------------------------------------------------------------------
             .Where(New TField("E", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Sucursales))
-            .Where(New TField("AXB", "Bodega_ID"), OperadoresFiltros.In_, New TConjunto(_Param.Bodegas))
-            .Where(New TField("C", "Categoria_ID"), OperadoresFiltros.In_, New TConjunto(_Param.Categorias))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AXB", "Bodega_ID"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            .Where(New TField("C", "Categoria_ID"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
             ' With all items selected, no item filter is added.
             If _Param.TodosArticulos = False Then
-                .Where(New TField("AXB", "Articulo_ID"), OperadoresFiltros.In_, New TConjunto(_Param.Articulos))
+                .Where(New TField("AXB", "Articulo_ID"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             'Join
@@ -63,11 +63,11 @@ Public Class TRepInv_LocalizacionDeArticulos
                 Case 0 ' Positivas, diferente de cero
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 1 ' Positivas y/o cero
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2 ' Negativas, diferente de cero
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3 ' Negativas y/o cero
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 4 ' Existencia igual a Cero
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5 ' Existencia diferente de Cero
@@ -229,36 +229,36 @@ Public Class TRepInv_SaldosConCosto
 
             ' Parameters are passed without names, so this order (company, branches, warehouses,
             ' items, stock condition) must match the procedure's parameter list.
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.InParam)
-            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.InParam)
-            .Param(New TConjuntoString(_Param.Bodegas), TTipoParamSP.InParam)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+            .Param(New TConjuntoString(_Param.Bodegas), TTipoParamSP.Input)
 
 
             If _Param.TodosArticulos = True Then
                 ' A single space is sent in place of an item list to mean no item filter.
-                .Param(New TValue(" "), TTipoParamSP.InParam)
+                .Param(New TValue(" "), TTipoParamSP.Input)
             Else
-                .Param(New TConjuntoString(Subconjunto_Articulo), TTipoParamSP.InParam)
+                .Param(New TConjuntoString(Subconjunto_Articulo), TTipoParamSP.Input)
             End If
 
 
             ' The condition is sent as a text comparison fragment against zero.
             Select Case _Param.Cantidad_Existencia
                 Case 0 ' Positivas
-                    .Param(New TValue("> 0"), TTipoParamSP.InParam)
+                    .Param(New TValue("> 0"), TTipoParamSP.Input)
                 Case 1 ' Positivas y/o cero
-                    .Param(New TValue(">= 0"), TTipoParamSP.InParam)
+                    .Param(New TValue(">= 0"), TTipoParamSP.Input)
                 Case 2 ' Negativas, diferente de cero
-                    .Param(New TValue("< 0"), TTipoParamSP.InParam)
+                    .Param(New TValue("< 0"), TTipoParamSP.Input)
                 Case 3 ' Negativas y /o cero
-                    .Param(New TValue("<= 0"), TTipoParamSP.InParam)
+                    .Param(New TValue("<= 0"), TTipoParamSP.Input)
                 Case 4 ' Existencia igual a Cero
-                    .Param(New TValue("= 0"), TTipoParamSP.InParam)
+                    .Param(New TValue("= 0"), TTipoParamSP.Input)
                 Case 5 ' Existencia diferente de Cero
-                    .Param(New TValue("<>0"), TTipoParamSP.InParam)
+                    .Param(New TValue("<>0"), TTipoParamSP.Input)
                 Case 6
                     ' A blank condition means any stock value.
-                    .Param(New TValue(" "), TTipoParamSP.InParam)
+                    .Param(New TValue(" "), TTipoParamSP.Input)
 
                     'SubQuery automático
 

@@ -15,35 +15,35 @@ Public Class TRepInv_SaldosXDepartamento
         _Store_Procedure.SpName = "Rep_Inv_ExistenciasXDep"
 
         ' Parameters are added in call order, which must match the procedure's parameter order.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Bodegas), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Departamentos), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Bodegas), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Departamentos), TTipoParamSP.Input)
         If _Param.TodosArticulos Then
-            _Store_Procedure.Param(New TValue(" "), TTipoParamSP.Entrada)
+            _Store_Procedure.Param(New TValue(" "), TTipoParamSP.Input)
         Else
             ' Single quotes are doubled so an item code containing one stays inside a quoted SQL
             ' literal.
-            _Store_Procedure.Param(New TConjuntoString(_Param.Articulos.Replace("'", "''")), TTipoParamSP.Entrada)
+            _Store_Procedure.Param(New TConjuntoString(_Param.Articulos.Replace("'", "''")), TTipoParamSP.Input)
         End If
 
         ' Values outside 0 to 6 add no parameter, so the procedure gets one argument fewer. Case 6
         ' sends a blank instead of a comparison.
         Select Case _Param.Cantidad_Existencia
             Case 0
-                _Store_Procedure.Param(New TValue("> 0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue("> 0"), TTipoParamSP.Input)
             Case 1
-                _Store_Procedure.Param(New TValue(">= 0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue(">= 0"), TTipoParamSP.Input)
             Case 2
-                _Store_Procedure.Param(New TValue("< 0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue("< 0"), TTipoParamSP.Input)
             Case 3
-                _Store_Procedure.Param(New TValue("<= 0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue("<= 0"), TTipoParamSP.Input)
             Case 4
-                _Store_Procedure.Param(New TValue("= 0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue("= 0"), TTipoParamSP.Input)
             Case 5
-                _Store_Procedure.Param(New TValue("<>0"), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue("<>0"), TTipoParamSP.Input)
             Case 6
-                _Store_Procedure.Param(New TValue(" "), TTipoParamSP.Entrada)
+                _Store_Procedure.Param(New TValue(" "), TTipoParamSP.Input)
         End Select
 
     End Sub

@@ -37,25 +37,25 @@ Public Class TRepInv_SaldosXMarca
             .From(New TFrom("Articulo_X_Sucursal", "AXS"))
 
             '---- Condiciones para la tabla principal 
-            .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Sucursales))
-            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Bodegas))
+            .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("SUC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
 
             ' Warehouses are matched on company and branch as well as id, so a Bodega_Id under
             ' another branch is not joined.
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("SUC", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("SUC", "Suc_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUC", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUC", "Suc_Id"))
 
-            .Where(New TField("M", "Marca_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Marcas))
+            .Where(New TField("M", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
 
             ' Articles are reached through their brand, so only articles of the chosen brands
             ' appear.
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("M", "Emp_Id"))
-            .Where(New TField("A", "Marca_Id"), OperadoresFiltros._Igual, New TField("M", "Marca_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("M", "Emp_Id"))
+            .Where(New TField("A", "Marca_Id"), OperadoresFiltros.Igual, New TField("M", "Marca_Id"))
 
-            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
-            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros._Igual, New TField("B", "Bodega_Id"))
+            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
             ' Cantidad_Existencia picks the stock condition: 0 positive, 1 zero or more, 2 zero or
             ' less, 3 negative, 4 exactly zero, 5 anything but zero. 6, and any other value, adds
             ' no condition, so every balance is listed.
@@ -63,33 +63,33 @@ Public Class TRepInv_SaldosXMarca
                 Case 0
                     ' The condition tests the summed stock, so it goes in Having rather than
                     ' Where.
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._Mayor, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 1
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._MAIG_que, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._MEIG_que, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 3
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._Menor, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 4
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._Igual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros._Distinto, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Diferente, New TValue(0))
                 Case 6
             End Select
             ' Rows with a warehouse id of zero or less are always left out, whatever warehouses
             ' were chosen.
-            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros._Mayor, New TValue(0))
+            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.Mayor, New TValue(0))
             If Not _Param.TodosArticulos Then
-                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Articulos))
+                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros._Igual, New TField("A", "Emp_Id"))
-            .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros._Igual, New TField("A", "Articulo_Id"))
+            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
             ' Costs are matched per branch, not per warehouse, so every warehouse of a branch
             ' shows the same current and last cost for an article.
-            .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros._Igual, New TField("AXB", "Emp_Id"))
-            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros._Igual, New TField("AXB", "Suc_Id"))
-            .Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros._Igual, New TField("AXB", "Articulo_Id"))
+            .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_Id"))
+            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXB", "Suc_Id"))
+            .Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
 
             .OrdenBy("SUC", "Suc_Nombre")
             .OrdenBy("B", "Bodega_Nombre")

@@ -17,7 +17,7 @@ Public Class TRepInv_SaldosXMinMax
                 .AddWhen(New TValue(0), New TValue("Cantidad"))
             End With
             ' Cobertura is days of stock at the daily average: 120 units at 4 a day give 30.
-            Dim Exp_Cobertura As New TExpOperation(New TField("AXC", "AXC_Existencia_Total"), OperacionExp._Dividido, New TField("AXC", "AXC_Promedio_Diario"), "Cobertura")
+            Dim Exp_Cobertura As New TExpOperation(New TField("AXC", "AXC_Existencia_Total"), OperacionExp.Div, New TField("AXC", "AXC_Promedio_Diario"), "Cobertura")
             ' When the daily average is 0 the column returns 0 instead of dividing; any other
             ' average gives the quotient.
             Dim Cs_Cobertura As New TCase(New TField("AXC", "AXC_Promedio_Diario"), Exp_Cobertura, "Cobertura")
@@ -46,25 +46,25 @@ Public Class TRepInv_SaldosXMinMax
             .From(New TFrom("Articulo_X_Compra", "AxC"))
 
             '---- Condiciones para la tabla principal 
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("S", "Suc_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Sucursales))
-            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Bodegas))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
 
             If Not _Param.TodosArticulos Then
-                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._EsUnode, New TConjunto(_Param.Articulos))
+                .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("S", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("S", "Suc_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
             ' Purchase figures are matched per company, branch and warehouse, so each row is one
             ' article in one warehouse.
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros._Igual, New TField("AxC", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros._Igual, New TField("AxC", "Suc_Id"))
-            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros._Igual, New TField("AxC", "Bodega_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("AxC", "Suc_Id"))
+            .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("AxC", "Bodega_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("AxC", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("AxC", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AxC", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AxC", "Articulo_Id"))
 
             .OrdenBy("S", "Suc_Nombre")
             .OrdenBy("B", "Bodega_Nombre")

@@ -47,51 +47,51 @@ Public Class TRepInv_SaldosXSubcategoria
             ' string literal passed to the table function. For example, O'Neil becomes O''Neil.
             .From(New TFrom("FN_Tabla_Sucursal('" & Replace(_Param.Categorias, "'", "''") & "')", "SUB", False))
             .From(New TFrom("FN_Tabla_Bodega('" & Replace(_Param.BodegasID, "'", "''") & "')", "H", False))
-            .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros.oIn, New TValue(_Param.Empresa))
-            .Where(New TField("H", "Suc_Id"), OperadoresFiltros.oIgual, New TField("AXB", "Suc_Id"))
-            .Where(New TField("H", "Bod_Id"), OperadoresFiltros.oIgual, New TField("AXB", "Bodega_Id"))
-            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.oIgual, New TField("SUC", "Emp_Id"))
-            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.oIgual, New TField("SUC", "Suc_Id"))
-            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.oIgual, New TField("B", "Emp_Id"))
-            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.oIgual, New TField("B", "Suc_Id"))
-            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.oIgual, New TField("B", "Bodega_Id"))
+            .Where(New TField("SUC", "Emp_Id"), OperadoresFiltros.En, New TValue(_Param.Empresa))
+            .Where(New TField("H", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXB", "Suc_Id"))
+            .Where(New TField("H", "Bod_Id"), OperadoresFiltros.Igual, New TField("AXB", "Bodega_Id"))
+            .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("SUC", "Emp_Id"))
+            .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("SUC", "Suc_Id"))
+            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
             ' Cantidad_Existencia picks how summed stock is compared with zero: 0 is >, 1 is >=, 2
             ' is <, 3 is <=, 4 is = and 5 is <>. A value of 6, or any other value, adds no Having,
             ' so every balance is listed.
             Select Case _Param.Cantidad_Existencia
                 Case 0 'MAYOR QUE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oMayor, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 1 'MAYOR IGUAL QUE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oMayorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2 'MENOR QUE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oMenor, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3 'MENOR IGUAL QUE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oMenorIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 4 'IGUAL QUE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oIgual, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5 'DIFERENTE DE '0'
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.oDiferente, New TValue(0))
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Diferente, New TValue(0))
                 Case 6 'TODOS
             End Select
 
 
             ' Only warehouses with an id above zero are included.
-            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.oMayor, New TValue(0))
-            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.oIgual, New TField("A", "Emp_Id"))
-            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.oIgual, New TField("A", "Categoria_Id"))
-            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.oIgual, New TField("C", "Emp_Id"))
-            .Where(New TField("S", "Categoria_Id"), OperadoresFiltros.oIgual, New TField("C", "Categoria_Id"))
+            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.Mayor, New TValue(0))
+            .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("A", "Categoria_Id"))
+            .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("S", "Categoria_Id"), OperadoresFiltros.Igual, New TField("C", "Categoria_Id"))
             If Not _Param.TodosArticulos Then
-                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.oIn, New TConjunto(_Param.Articulos))
+                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
-            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.oIgual, New TField("A", "Emp_Id"))
-            .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.oIgual, New TField("A", "Articulo_Id"))
-            .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.oIgual, New TField("AXB", "Emp_Id"))
-            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.oIgual, New TField("AXB", "Suc_Id"))
-            .Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.oIgual, New TField("AXB", "Articulo_Id"))
-            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.oIgual, New TField("S", "SubCategoria_Id"))
-            .Where(New TField("A", "Categoria_ID"), OperadoresFiltros.oIgual, New TField("SUB", "Emp_ID"))
-            .Where(New TField("A", "SubCategoria_ID"), OperadoresFiltros.oIgual, New TField("SUB", "Suc_ID"))
+            .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
+            .Where(New TField("AXS", "Emp_Id"), OperadoresFiltros.Igual, New TField("AXB", "Emp_Id"))
+            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.Igual, New TField("AXB", "Suc_Id"))
+            .Where(New TField("AXS", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AXB", "Articulo_Id"))
+            .Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("S", "SubCategoria_Id"))
+            .Where(New TField("A", "Categoria_ID"), OperadoresFiltros.Igual, New TField("SUB", "Emp_ID"))
+            .Where(New TField("A", "SubCategoria_ID"), OperadoresFiltros.Igual, New TField("SUB", "Suc_ID"))
             ' Rows are ordered by branch, warehouse, category and article name for printing.
             .OrdenBy("SUC", "Suc_Nombre")
             .OrdenBy("B", "Bodega_Nombre")

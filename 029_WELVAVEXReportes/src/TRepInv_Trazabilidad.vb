@@ -18,14 +18,14 @@ Public Class TRepInv_Trazabilidad
 
         _Store_Procedure.ResultData = True
         _Store_Procedure.SpName = "Rep_Trazabilidad"
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Empresa), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Empresa), TTipoParamSP.Input)
         ' The branch and document-type sets are sent as string sets, not as the TConjunto used by
         ' the query-based reports.
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TConjuntoString(_Param.Sucursales), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TConjuntoString(_Param.TiposDocumentosAConta), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.AsociadoAConta), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TConjuntoString(_Param.TiposDocumentosAConta), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.AsociadoAConta), TTipoParamSP.Input)
 
 
     End Sub

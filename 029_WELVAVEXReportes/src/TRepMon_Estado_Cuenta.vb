@@ -54,8 +54,8 @@ Public Class TRepMon_Estado_Cuenta
 
             ' yyyyMMdd text with style 112 is read the same whatever the server's date
             ' settings.
-            .Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Mayor_Igual, New TField("Convert(Datetime,'" & Fecha_ini.ToString("yyyyMMdd") & "',112)"))
-            .Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Menor_Que, New TField("Convert(Datetime,'" & Fecha_fin.ToString("yyyyMMdd") & "',112)"))
+            .Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TField("Convert(Datetime,'" & Fecha_ini.ToString("yyyyMMdd") & "',112)"))
+            .Where(New TField("A", "Mov_Fecha"), OperadoresFiltros.Menor, New TField("Convert(Datetime,'" & Fecha_fin.ToString("yyyyMMdd") & "',112)"))
 
             ' These filters tie each movement to its own card header. Without them every
             ' movement would repeat per card.

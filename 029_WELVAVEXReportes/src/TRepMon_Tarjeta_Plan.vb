@@ -15,7 +15,7 @@ Public Class TRepMon_Tarjeta_Plan
     Protected Overrides Sub Generar_Query()
 
         ' Inner join: a card with no customer row in the same company is left out.
-        Dim _Join As New TJoin(TTipoJoin.Inner_Join, "Cliente", "B", True)
+        Dim _Join As New TJoin(TTipoJoin.Inner, "Cliente", "B", True)
         _Join.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
         _Join.Where(New TField("A", "MonederoTarj_Cliente_Id"), OperadoresFiltros.Igual, New TField("B", "Cliente_Id"))
 

@@ -15,7 +15,7 @@ Public Class TRepOrdenLocal_Resumido
     Protected Overrides Sub Generar_Query()
         ' A left join keeps orders that have no matching row in Seg_Usuario, such as orders no
         ' user has applied yet.
-        Dim mUsuario As New TJoin(TTipoJoin.JLeft, "Seg_Usuario", "U", True)
+        Dim mUsuario As New TJoin(TTipoJoin.Left, "Seg_Usuario", "U", True)
         mUsuario.Where(New TField("U", "Usuario_ID"), OperadoresFiltros.Igual, New TField("A", "Orden_Usuario_Aplica"))
 
         With _Query
@@ -65,15 +65,15 @@ Public Class TRepOrdenLocal_Resumido
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Both bounds are inclusive: with 100 and 200, orders 100 and 200 are both kept.
-            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Mayor_o_igual, New TValue(_Param.Valor_Minimo))
-            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Valor_Maximo))
-            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.IN, New TConjunto(_Param.Proveedores))
+            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
+            .Where(New TField("A", "Prov_Id"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
             ' Compares the stored creation value directly, with no conversion to a day string as
             ' in the slip report.
-            .Where(New TField("A", "Orden_Fecha_Crea"), OperadoresFiltros.Mayor_o_igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Orden_Fecha_Crea"), OperadoresFiltros.Menor_o_igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("A", "Orden_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Orden_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
 
     End Sub

@@ -55,7 +55,7 @@ Public Class TRepPrePrecioMaximoPublico
 
 
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AXS", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' The above-maximum filter applies only when Precio_Maximo is the text "0". Otherwise
             ' every price is listed, exceeded or not.
@@ -87,7 +87,7 @@ Public Class TRepPrePrecioMaximoPublico
             End If
 
             ' The article set is applied only when not all articles are requested.
-            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+            If Not _Param.TodosArticulos Then .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
 
 
             'Ordenamiento del query

@@ -14,7 +14,7 @@ Public Class TRepPrePrecioPoliticaAsignada
         With _Query
             ' Left join, so an article whose main supplier has no Proveedor row is kept and
             ' gets a null supplier name.
-            Dim wJoinProveedor As New TJoin(TTipoJoin.Left_Join, "Proveedor", "E", True)
+            Dim wJoinProveedor As New TJoin(TTipoJoin.Left, "Proveedor", "E", True)
             With wJoinProveedor
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("A", "Articulo_Proveedor_Principal"), OperadoresFiltros.Igual, New TField("E", "Prov_Id"))
@@ -23,19 +23,19 @@ Public Class TRepPrePrecioPoliticaAsignada
             ' A null supplier name becomes the text "Proveedor No Asignado", and the column is
             ' always named Prov_Nombre for the report.
             Dim wProveedorNoAsignado As TIsNull = New TIsNull(New TField("E", "Prov_Nombre"), New TValue("Proveedor No Asignado"), "Prov_Nombre")
-            Dim wJoinPrecioArticuloXSucursal As New TJoin(TTipoJoin.Left_Join, "Precio_Articulo_X_Sucursal", "F", True)
+            Dim wJoinPrecioArticuloXSucursal As New TJoin(TTipoJoin.Left, "Precio_Articulo_X_Sucursal", "F", True)
             With wJoinPrecioArticuloXSucursal
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
                 .Where(New TField("A", "Articulo_id"), OperadoresFiltros.Igual, New TField("F", "Articulo_id"))
             End With
             ' Joined through the first-price policy column only, so any other price policies
             ' are not shown.
-            Dim wJoinPrecioPolitica As New TJoin(TTipoJoin.Left_Join, "Precio_Politica", "H", True)
+            Dim wJoinPrecioPolitica As New TJoin(TTipoJoin.Left, "Precio_Politica", "H", True)
             With wJoinPrecioPolitica
                 .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
                 .Where(New TField("F", "PAxS_Politica_Precio1"), OperadoresFiltros.Igual, New TField("H", "Politica_Id"))
             End With
-            Dim wJoinSucursal As New TJoin(TTipoJoin.Left_Join, "Sucursal", "G", True)
+            Dim wJoinSucursal As New TJoin(TTipoJoin.Left, "Sucursal", "G", True)
             With wJoinSucursal
                 .Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
                 .Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("G", "Suc_Id"))
@@ -83,10 +83,10 @@ Public Class TRepPrePrecioPoliticaAsignada
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             ' This filter is on a left-joined column, so rows with no branch price drop out.
             ' Only articles priced in a chosen branch remain.
-            .Where(New TField("G", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Categorias))
+            .Where(New TField("G", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
 
-            .Where(New TField("A", "Tipo_Articulo_Id"), OperadoresFiltros.In_, New TConjunto(_Param.TipoArticulos))
+            .Where(New TField("A", "Tipo_Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.TipoArticulos))
         End With
     End Sub
     Protected Overrides Sub LlenarDataSet(ByVal Dt As System.Data.DataTable)

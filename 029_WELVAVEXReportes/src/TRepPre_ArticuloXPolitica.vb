@@ -16,10 +16,10 @@ Public Class TRepPre_ArticuloXPolitica
 
         _Store_Procedure.SpName = "Precio_Politica_Reporte"
         _Store_Procedure.ResultData = True
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.In)
-        _Store_Procedure.Param(New TValue(_Param.Valor_Minimo), TTipoParamSP.In)
-        _Store_Procedure.Param(New TValue(_Param.Sucursal), TTipoParamSP.In)
-        _Store_Procedure.Param(New TValue(_Param.Articulos), TTipoParamSP.In)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Valor_Minimo), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Sucursal), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Articulos), TTipoParamSP.Input)
 
     End Sub
 

@@ -14,7 +14,7 @@ Public Class TRepPre_PoliticaArticulo
         With _Query
             ' Left join, so an article with no tax row is kept and its tax counts as 0. An
             ' article with several tax rows gives one output row per tax.
-            Dim wJoinImpuestoArticulo As New TJoin(TTipoJoin.Left_Join, "Impuesto_Articulo", "I", True)
+            Dim wJoinImpuestoArticulo As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "I", True)
             With wJoinImpuestoArticulo
                 .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
                 .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("I", "Articulo_Id"))
@@ -72,9 +72,9 @@ Public Class TRepPre_PoliticaArticulo
             ' here.
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Sucursales))
-            .Where(New TField("C", "Tipo_Articulo_id"), OperadoresFiltros.In_, New TConjunto(_Param.TipoArticulos))
-            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.In_, New TConjunto(_Param.Categorias))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("C", "Tipo_Articulo_id"), OperadoresFiltros.En, New TConjunto(_Param.TipoArticulos))
+            .Where(New TField("C", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
         End With
     End Sub
     Protected Overrides Sub LlenarDataSet(ByVal Dt As System.Data.DataTable)

@@ -34,8 +34,8 @@ Public Class TRepPre_PoliticaModifica
             ' The update timestamp is cut to yyyyMMdd text, so both bounds are inclusive whole
             ' days. Fecha_Inicio and Fecha_Fin must use the same format, because the
             ' comparison is between strings.
-            .Where(New TDateTOString(New TField("A", "Politica_Fec_Actualizacion"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Politica_Fec_Actualizacion"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Politica_Fec_Actualizacion"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Politica_Fec_Actualizacion"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
         End With
     End Sub
     Protected Overrides Sub LlenarDataSet(ByVal Dt As System.Data.DataTable)

@@ -140,15 +140,15 @@ Public Class TRepPre_PrecioSinAplicar
 
 
             .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Each of the six slot states must differ from "A". An article-branch with any
             ' slot in state "A" is left out of the report.
-            .Where(New TField("A", "PAxS_Precio1_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
-            .Where(New TField("A", "PAxS_Precio2_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
-            .Where(New TField("A", "PAxS_Precio3_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
-            .Where(New TField("A", "PAxS_Precio4_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
-            .Where(New TField("A", "PAxS_Precio5_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
-            .Where(New TField("A", "PAxS_Precio6_Estado"), OperadoresFiltros.Distinto, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio1_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio2_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio3_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio4_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio5_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
+            .Where(New TField("A", "PAxS_Precio6_Estado"), OperadoresFiltros.Diferente, New TValue("A"))
 
         End With
     End Sub

@@ -53,16 +53,16 @@ Public Class TRepPrefactXUsuario
         _Query.From(New TFrom("Sucursal", "S", True))
 
         _Query.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-        _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+        _Query.Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
         ' Both bounds are inclusive, so equal Valor_Minimo and Valor_Maximo select a single user.
-        _Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Valor_Minimo))
-        _Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Valor_Maximo))
+        _Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Valor_Minimo))
+        _Query.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Valor_Maximo))
 
         ' Dates are compared as yyyyMMdd text, so the time of day is ignored and both ends are
         ' inclusive. Fecha_Inicio and Fecha_Fin must use the same eight-digit form for text order
         ' to match date order.
-        _Query.Where(New TDateTOString(New TField("A", "Prefactura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-        _Query.Where(New TDateTOString(New TField("A", "Prefactura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+        _Query.Where(New TDateTOString(New TField("A", "Prefactura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+        _Query.Where(New TDateTOString(New TField("A", "Prefactura_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
 
         ' These conditions work as inner joins. A pre-invoice with no matching user, seller or

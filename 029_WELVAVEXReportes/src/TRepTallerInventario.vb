@@ -14,7 +14,7 @@ Public Class TRepTallerInventario
 
 	Protected Overrides Sub Generar_Query()
 		' Display date aliased "Fecha". Both query branches share it.
-		Dim DateTOString As New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaReporte, "Fecha")
+		Dim DateTOString As New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.ddMMYYYY, "Fecha")
 
 
 		' With this flag, Articulo is left-joined so repairs stay in the result even when their
@@ -26,14 +26,14 @@ Public Class TRepTallerInventario
 				Dim [When] = New TCase(New TIsNull(New TField("B", "Categoria_Id"), New TValue(0)), New TValue("En el Cátalogo"), "Esta")
 				[When].AddWhen(New TValue(0), New TValue("Fuera del Cátalogo"))
 
-				Dim JoinArticulo As New TJoin(TTipoJoin.LeftJoin, "Articulo", "B")
+				Dim JoinArticulo As New TJoin(TTipoJoin.Left, "Articulo", "B")
 				JoinArticulo.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 				JoinArticulo.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 				' The category and brand filters sit in the join condition, not the WHERE clause.
 				' A repair whose article fails them is kept and labelled out of catalogue, not
 				' dropped.
-				JoinArticulo.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Categorias))
-				JoinArticulo.Where(New TField("B", "Marca_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Marcas))
+				JoinArticulo.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
+				JoinArticulo.Where(New TField("B", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
 
 				.Selected(New TField("A", "Cliente_Nombre", "Cliente"))
 				.Selected(New TField("C", "Cliente_Telefono_Casa", "Telefono"))
@@ -52,24 +52,24 @@ Public Class TRepTallerInventario
 				.From(New TFrom("Taller_Cliente", "C"))
 
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Talleres))
+				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.En, New TConjunto(_Param.Talleres))
 				' Both bounds are inclusive and compare formatted strings. Fecha_Inicio and
 				' Fecha_Fin must use the FechaSQL_Inicio format for the order to hold.
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 				' Inclusive client id range. Clientes_Inicial greater than Clientes_Final returns
 				' no rows.
-				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Clientes_Inicial))
-				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorIgual, New TValue(_Param.Clientes_Final))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Clientes_Inicial))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Clientes_Final))
 
 				' Empty text skips the article filter. Otherwise EsArticuloId picks a
 				' contains-match on the id or on the name.
 				If _Param.ArticuloIdNombre <> "" Then
 
 					If _Param.EsArticuloId Then
-						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue(_Param.ArticuloIdNombre))
 					Else
-						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TValue(_Param.ArticuloIdNombre))
 					End If
 				End If
 
@@ -99,18 +99,18 @@ Public Class TRepTallerInventario
 				.From(New TFrom("Taller_Cliente", "C"))
 
 				.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Talleres))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.FechaSQL_Inicio), OperadoresFiltros.MenorIgual, New TValue(_Param.Fecha_Fin))
-				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorIgual, New TValue(_Param.Clientes_Inicial))
-				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorIgual, New TValue(_Param.Clientes_Final))
+				.Where(New TField("A", "Taller_Id"), OperadoresFiltros.En, New TConjunto(_Param.Talleres))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+				.Where(New TDateTOString(New TField("A", "Reparacion_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Clientes_Inicial))
+				.Where(New TField("A", "Cliente_Id"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Clientes_Final))
 
 				If _Param.ArticuloIdNombre <> "" Then
 
 					If _Param.EsArticuloId Then
-						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Parecido, New TValue(_Param.ArticuloIdNombre))
 					Else
-						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Contiene, New TValue(_Param.ArticuloIdNombre))
+						.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TValue(_Param.ArticuloIdNombre))
 					End If
 
 				End If
@@ -119,8 +119,8 @@ Public Class TRepTallerInventario
 
 				.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 				.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
-				.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Categorias))
-				.Where(New TField("B", "Marca_Id"), OperadoresFiltros.EsUnoDeLos, New TConjunto(_Param.Marcas))
+				.Where(New TField("B", "Categoria_Id"), OperadoresFiltros.En, New TConjunto(_Param.Categorias))
+				.Where(New TField("B", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
 
 				.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
 				.Where(New TField("C", "Cliente_Id"), OperadoresFiltros.Igual, New TField("A", "Cliente_Id"))

@@ -57,12 +57,12 @@ Public Class TRepVentas_Tarjeta_Caja
             .Where(New TField("FP", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TD", "Tipo_Id"))
 
             .Where(New TField("FP", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Payments with register or document id 0 are excluded.
             .Where(New TField("FP", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FP", "Factura_Id"), OperadoresFiltros.Diferente, New TValue(0))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' Only card payments are kept (FormasPago.Tarjeta = 2).
             .Where(New TField("FP", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(FormasPago.Tarjeta))
 
@@ -97,11 +97,11 @@ Public Class TRepVentas_Tarjeta_Caja
             .Where(New TField("FP", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("TD", "Tipo_Id"))
 
             .Where(New TField("FP", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("FP", "Caja_Id"), OperadoresFiltros.Diferente, New TValue(0))
             .Where(New TField("FP", "Ticket_Id"), OperadoresFiltros.Diferente, New TValue(0))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_o_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_o_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("FP", "Tipo_Id"), OperadoresFiltros.Igual, New TValue(FormasPago.Tarjeta))
             .OrdenBy("S", "Suc_Nombre")
         End With

@@ -83,15 +83,15 @@ Public Class TRepVentas_Tarjeta_Cajero : Inherits TReporteBase
             .Where(New TField("FE", "Usuario_Id"), OperadoresFiltros.IGUAL, New TField("U", "Usuario_Id"))
 
             .Where(New TField("FP", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.DENTRO_DE, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             ' Rows with a zero cash register or document number are left out.
             .Where(New TField("FP", "Caja_Id"), OperadoresFiltros.MAYOR, New TValue(0))
             .Where(New TField("FP", "Factura_Id"), OperadoresFiltros.MAYOR, New TValue(0))
             ' The payment date is compared as yyyyMMdd text, so its time of day does not matter
             ' and both bounds are inclusive.
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("FP", "Tipo_Id"), OperadoresFiltros.IGUAL, New TValue(FormasPago.Tarjeta))
 
@@ -142,12 +142,12 @@ Public Class TRepVentas_Tarjeta_Cajero : Inherits TReporteBase
             .Where(New TField("FE", "Usuario_Id"), OperadoresFiltros.IGUAL, New TField("U", "Usuario_Id"))
 
             .Where(New TField("FP", "Emp_Id"), OperadoresFiltros.IGUAL, New TValue(_Param.Empresa))
-            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.DENTRO_DE, New TConjunto(_Param.Sucursales))
+            .Where(New TField("FP", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             .Where(New TField("FP", "Caja_Id"), OperadoresFiltros.MAYOR, New TValue(0))
             .Where(New TField("FP", "Ticket_Id"), OperadoresFiltros.MAYOR, New TValue(0))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MAYOR_IGUAL, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MENOR_IGUAL, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("FP", "Pago_Fecha"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("FP", "Tipo_Id"), OperadoresFiltros.IGUAL, New TValue(FormasPago.Tarjeta))
 

@@ -22,8 +22,8 @@ Public Class TRep_Evento
 
         _Store_Procedure.SpName = "Rep_Evento"
         ' Parameters are added in this order: company first, then event.
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Parametro)
-        _Store_Procedure.Param(New TValue(_Param.Evento_Id), TTipoParamSP.Parametro)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Evento_Id), TTipoParamSP.Input)
 
     End Sub
 

@@ -22,25 +22,25 @@ Public Class TRepFact_FactElectAlertas
         Dim Q_Fact As New TQuery(_Transaccion.Conexion)
         Dim Q_TK As New TQuery(_Transaccion.Conexion)
 
-        Dim J_Fan As New TJoin(TTipoJoin.LEFT_JOIN, "Factura_Electronica", "A", True)
-        J_Fan.Where(New TField("A", "Emp_Id"), OperadoresFiltros.egual, New TField("B", "Emp_Id"))
-        J_Fan.Where(New TField("A", "Suc_Id"), OperadoresFiltros.egual, New TField("B", "Suc_Id"))
-        J_Fan.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.egual, New TField("B", "TipoDoc_Id"))
-        J_Fan.Where(New TField("A", "SubDoc_id"), OperadoresFiltros.egual, New TField("B", "SubDoc_id"))
-        J_Fan.Where(New TField("A", "Caja_Id"), OperadoresFiltros.egual, New TField("B", "Caja_Id"))
-        J_Fan.Where(New TField("A", "Factura_Id"), OperadoresFiltros.egual, New TField("B", "Factura_Id"))
+        Dim J_Fan As New TJoin(TTipoJoin.Left, "Factura_Electronica", "A", True)
+        J_Fan.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        J_Fan.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+        J_Fan.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+        J_Fan.Where(New TField("A", "SubDoc_id"), OperadoresFiltros.Igual, New TField("B", "SubDoc_id"))
+        J_Fan.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+        J_Fan.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
 
-        Dim J_Suc As New TJoin(TTipoJoin.LEFT_JOIN, "Sucursal", "S", True)
-        J_Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.egual, New TField("S", "Emp_Id"))
-        J_Suc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.egual, New TField("S", "Suc_Id"))
+        Dim J_Suc As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+        J_Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+        J_Suc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
-        Dim J_Doc As New TJoin(TTipoJoin.LEFT_JOIN, "Subdocumento", "SD", True)
-        J_Doc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.egual, New TField("SD", "Emp_Id"))
-        J_Doc.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.egual, New TField("SD", "Doc_Id"))
-        J_Doc.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.egual, New TField("SD", "SubDoc_Id"))
+        Dim J_Doc As New TJoin(TTipoJoin.Left, "Subdocumento", "SD", True)
+        J_Doc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("SD", "Emp_Id"))
+        J_Doc.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("SD", "Doc_Id"))
+        J_Doc.Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.Igual, New TField("SD", "SubDoc_Id"))
 
-        Dim J_Doc_Tipo_nombre As New TJoin(TTipoJoin.LEFT_JOIN, "Subdocumento_Tipo_Consecutivo", "SDC", True)
-        J_Doc_Tipo_nombre.Where(New TField("SD", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.egual, New TField("SDC", "SubDoc_Tipo_Consecutivo"))
+        Dim J_Doc_Tipo_nombre As New TJoin(TTipoJoin.Left, "Subdocumento_Tipo_Consecutivo", "SDC", True)
+        J_Doc_Tipo_nombre.Where(New TField("SD", "SubDoc_Tipo_Consecutivo"), OperadoresFiltros.Igual, New TField("SDC", "SubDoc_Tipo_Consecutivo"))
 
         With Q_TK
             .Selected(New TField("CAST(S.Suc_Id AS VARCHAR(5)) + ' - ' + S.Suc_Nombre Sucursal"))
@@ -67,15 +67,15 @@ Public Class TRepFact_FactElectAlertas
 
             ' These filters apply to Factura_Electronica (A). A ticket or invoice with no
             ' electronic row has nulls here and is left out, despite the left join.
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.egual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Documentos))
-            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.superiorIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
+            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
             ' Adding one day with a strict less-than includes the whole last day. An end day
             ' of the 10th becomes before the 11th at 00:00, so a document at 23:59 on the 10th
             ' is included.
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.inferior, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
         End With
 
         With Q_Fact
@@ -99,18 +99,18 @@ Public Class TRepFact_FactElectAlertas
             .From(J_Doc)
             .From(J_Doc_Tipo_nombre)
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.egual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Documentos))
-            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.superiorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.inferior, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
+            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
             ' Only the last SELECT of the union carries the ORDER BY, and it names output
             ' aliases. Both SELECTs must therefore keep the same columns, in the same order,
             ' with the same aliases.
-            .OrdenBy("", "Sucursal", TipoOrden.ASC)
-            .OrdenBy("", "[Fecha Factura]", TipoOrden.ASC)
-            .OrdenBy("", "[Hora Factura]", TipoOrden.ASC)
+            .OrdenBy("", "Sucursal", TipoOrden.Ascendente)
+            .OrdenBy("", "[Fecha Factura]", TipoOrden.Ascendente)
+            .OrdenBy("", "[Hora Factura]", TipoOrden.Ascendente)
         End With
 
         ' Tickets and invoices are combined into one result. The same join objects serve both
@@ -222,17 +222,17 @@ Public Class TRep_Fact_Contingencias
 
         ' The filters below apply only to the header (A). Documents without a queue row still
         ' appear, with a null Error_Contingencia and Numero_Acceso.
-        Dim J_Fan As New TJoin(TTipoJoin.LEFT_JOIN, "FE_Cola_Contingencia_Histo", "B", True)
-        J_Fan.Where(New TField("A", "Emp_Id"), OperadoresFiltros.egual, New TField("B", "Emp_Id"))
-        J_Fan.Where(New TField("A", "Suc_Id"), OperadoresFiltros.egual, New TField("B", "Suc_Id"))
-        J_Fan.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.egual, New TField("B", "TipoDoc_Id"))
-        J_Fan.Where(New TField("A", "SubDoc_id"), OperadoresFiltros.egual, New TField("B", "SubDoc_id"))
-        J_Fan.Where(New TField("A", "Caja_Id"), OperadoresFiltros.egual, New TField("B", "Caja_Id"))
-        J_Fan.Where(New TField("A", "Factura_Id"), OperadoresFiltros.egual, New TField("B", "Factura_Id"))
+        Dim J_Fan As New TJoin(TTipoJoin.Left, "FE_Cola_Contingencia_Histo", "B", True)
+        J_Fan.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+        J_Fan.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
+        J_Fan.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TField("B", "TipoDoc_Id"))
+        J_Fan.Where(New TField("A", "SubDoc_id"), OperadoresFiltros.Igual, New TField("B", "SubDoc_id"))
+        J_Fan.Where(New TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TField("B", "Caja_Id"))
+        J_Fan.Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_Id"))
 
-        Dim J_Suc As New TJoin(TTipoJoin.LEFT_JOIN, "Sucursal", "S", True)
-        J_Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.egual, New TField("S", "Emp_Id"))
-        J_Suc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.egual, New TField("S", "Suc_Id"))
+        Dim J_Suc As New TJoin(TTipoJoin.Left, "Sucursal", "S", True)
+        J_Suc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
+        J_Suc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))
 
         With Q_TK
             .Selected(New TField("CAST(S.Suc_Id AS VARCHAR(5)) + ' - ' + S.Suc_Nombre Id_Sucursal"))
@@ -254,12 +254,12 @@ Public Class TRep_Fact_Contingencias
             .From(J_Suc)
 
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.egual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Documentos))
-            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.superiorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.inferior, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
+            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
         End With
 
@@ -281,18 +281,18 @@ Public Class TRep_Fact_Contingencias
             .From(J_Suc)
 
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros.egual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.Documentos))
-            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.dentro, New TConjunto(_Param.SubDocumentos))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.superiorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.inferior, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
+            .Where(New TField("A", "SubDoc_Id"), OperadoresFiltros.En, New TConjunto(_Param.SubDocumentos))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             ' Sorts the whole union by output aliases, so Q_TK must keep these aliases in the
             ' same column order.
-            .OrdenBy("", "Id_Sucursal", TipoOrden.ASC)
-            .OrdenBy("", "Fecha_Factura", TipoOrden.ASC)
-            .OrdenBy("", "Hora_Factura", TipoOrden.ASC)
+            .OrdenBy("", "Id_Sucursal", TipoOrden.Ascendente)
+            .OrdenBy("", "Fecha_Factura", TipoOrden.Ascendente)
+            .OrdenBy("", "Hora_Factura", TipoOrden.Ascendente)
         End With
 
         _Union.AddSql(Q_TK)

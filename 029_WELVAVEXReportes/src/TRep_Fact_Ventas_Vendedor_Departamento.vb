@@ -29,12 +29,12 @@ Public Class TRep_Fact_Ventas_Vendedor_Departamento : Inherits TReporteBase
         _Store_Procedure.ResultData = True
 
         'agregar parametros
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Direccion)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
 
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TValue(Fecha_Aux), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Direccion)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(Fecha_Aux), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Input)
 
     End Sub
 
@@ -53,12 +53,12 @@ Public Class TRep_Fact_Ventas_Vendedor_Departamento : Inherits TReporteBase
         _Store_Procedure.ResultData = True
 
         'agregar parametros
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Direccion)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
 
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TValue(Fecha_Aux), TTipoParamSP.Direccion)
-        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Direccion)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(Fecha_Aux), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Vendedores), TTipoParamSP.Input)
 
         If _Store_Procedure.Execute Then
             If Not IsNothing(_Store_Procedure.Data) Then

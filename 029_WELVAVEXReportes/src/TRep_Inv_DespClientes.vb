@@ -20,12 +20,12 @@ Public Class TRep_Inv_DespClientes
 
         _Store_Procedure.ResultData = True
         _Store_Procedure.SpName = "Rep_Inv_DespClientes"
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.CEDI), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Valor_Minimo), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Valor_Maximo), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.CEDI), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Valor_Minimo), TTipoParamSP.Input)
+        _Store_Procedure.Param(New WELVAVEX.AccesoDatos.TValue(_Param.Valor_Maximo), TTipoParamSP.Input)
 
     End Sub
 

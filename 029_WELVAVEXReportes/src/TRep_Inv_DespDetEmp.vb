@@ -35,8 +35,8 @@ Public Class TRep_Inv_DespDetEmp
 
             ' Dates are compared as yyyyMMdd text, so the time of day is ignored and the parameter
             ' must use the same format.
-            .Where(New TDateTOString(New TField("A", "Desp_Fecha_Fin_Preparado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Desp_Fecha_Fin_Preparado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Desp_Fecha_Fin_Preparado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Desp_Fecha_Fin_Preparado"), FormatoFechas.yyyyMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Inicio))
 
             ' Only headers in state "FI" are reported.
             .Where(New TField("A", "Desp_Estado_Despacho"), OperadoresFiltros.Igual, New TValue("FI"))

@@ -15,12 +15,12 @@ Public Class TRep_Inv_DespGuiaTransportista
         With _Store_Procedure
             .ResultData = True
             .SpName = "Rep_Inv_Desp_Guia_Transportista"
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.In)
-            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.In)
-            .Param(New TValue(_Param.EstadoGuiaTransportista), TTipoParamSP.In)
-            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.In)
-            .Param(New TValue(_Param.Fecha_Fin.AddDays(1)), TTipoParamSP.In)
-            .Param(New TValue(_Param.Camion), TTipoParamSP.In)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+            .Param(New TConjuntoString(_Param.Sucursales), TTipoParamSP.Input)
+            .Param(New TValue(_Param.EstadoGuiaTransportista), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Fin.AddDays(1)), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Camion), TTipoParamSP.Input)
         End With
     End Sub
 

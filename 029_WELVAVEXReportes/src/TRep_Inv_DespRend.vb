@@ -25,13 +25,13 @@ Public Class TRep_Inv_DespRend
             .SpName = "Rep_Inv_Desp_Rendimiento"
 
             '@Empresa bigint, @CEDI TCEDIPK, @Fecha_Inicio DateTime, @Fecha_Fin DateTime, @Horas int, @MINXLINEA Float
-            .Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-            .Param(New TValue(4), TTipoParamSP.Entrada)
-            .Param(New TValue(21), TTipoParamSP.Entrada)
-            .Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Entrada)
+            .Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+            .Param(New TValue(_Param.CEDI), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+            .Param(New TValue(4), TTipoParamSP.Input)
+            .Param(New TValue(21), TTipoParamSP.Input)
+            .Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Input)
 
             If .Execute Then
                 If Not IsNothing(.Data) Then
@@ -51,10 +51,10 @@ Public Class TRep_Inv_DespRend
         _Store_Procedure.SpName = "Rep_Inv_DespEstados_Fecha"
 
         '@Empresa bigint, @CEDI TCEDIPK,@Fecha_Inicio DateTime, @Fecha_Fin DateTime
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
 
     End Sub
 

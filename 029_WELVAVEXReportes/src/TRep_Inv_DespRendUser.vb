@@ -21,15 +21,15 @@ Public Class TRep_Inv_DespRendUser
         _Store_Procedure.SpName = "Rep_Inv_Desp_Rendimiento_X_User"
 
         '@Empresa bigint, @CEDI TCEDIPK, @Fecha_Inicio DateTime, @Fecha_Fin DateTime, @Horas int, @MINXLINEA Float, @USUARIO bigint
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(4), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(21), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(4), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(21), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Input)
         ' The user goes last, after the minutes-per-line value.
-        _Store_Procedure.Param(New TValue(_Param.Usuario), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Usuario), TTipoParamSP.Input)
 
     End Sub
 

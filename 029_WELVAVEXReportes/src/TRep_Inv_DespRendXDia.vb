@@ -20,12 +20,12 @@ Public Class TRep_Inv_DespRendXDia
         _Store_Procedure.SpName = "Rep_Inv_Desp_RendDiaXEmp"
 
         '@Empresa bigint, @CEDI TCEDIPK, @Fecha_Inicio DateTime, @Fecha_Fin DateTime, @MINXLINEA Float, @USUARIO bigint
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Usuario), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Usuario), TTipoParamSP.Input)
 
     End Sub
 

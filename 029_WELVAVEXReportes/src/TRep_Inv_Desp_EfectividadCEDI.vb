@@ -127,9 +127,9 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             .From(join1)
             .From(join2)
             .Where(New TField("IDE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("IDE", "Cedi_Id"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Cedis))
-            .Where(New TField("IDE", "Suc_Id"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Sucursales))
-            .Where(New TField("IDE", "Desp_Estado"), OperadoresFiltros.DentroDe, New TConjuntoString(estado))
+            .Where(New TField("IDE", "Cedi_Id"), OperadoresFiltros.En, New TConjunto(_Param.Cedis))
+            .Where(New TField("IDE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("IDE", "Desp_Estado"), OperadoresFiltros.En, New TConjuntoString(estado))
             ' Style 112 turns the timestamp into eight digits of year, month and day, so the time
             ' of day plays no part in the comparison.
             .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Aplicado, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
@@ -150,8 +150,8 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             .From(join1)
             .From(join2)
             .Where(New TField("IDE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("IDE", "Cedi_Id"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Cedis))
-            .Where(New TField("IDE", "Suc_Id"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Sucursales))
+            .Where(New TField("IDE", "Cedi_Id"), OperadoresFiltros.En, New TConjunto(_Param.Cedis))
+            .Where(New TField("IDE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' The quotes are part of the value, as with 'AP' in the suggested query.
             .Where(New TField("IDE", "Desp_Estado"), OperadoresFiltros.Igual, New TValue("'NO'"))
             .Where(New TField("Convert(varchar(10), IDE.Desp_Fecha_Anulado, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
@@ -173,8 +173,8 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             .From(New TFrom("Sugerido_Encabezado", "SE", True))
             .From(join11)
             .Where(New TField("SE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("SE", "Sugerido_Recibe_CEDI"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Cedis))
-            .Where(New TField("SD", "Suc_Id"), OperadoresFiltros.DentroDe, New TConjunto(_Param.Sucursales))
+            .Where(New TField("SE", "Sugerido_Recibe_CEDI"), OperadoresFiltros.En, New TConjunto(_Param.Cedis))
+            .Where(New TField("SD", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             .Where(New TField("SE", "Sugerido_Estado"), OperadoresFiltros.Igual, New TValue("'AP'"))
             .Where(New TField("SE", "Sugerido_Tipo"), OperadoresFiltros.Igual, New TValue(1))
             .Where(New TField("Convert(varchar(10), SE.Sugerido_Fecha_Aplica, 112)"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
@@ -182,7 +182,7 @@ Public Class TRep_Inv_Desp_EfectividadCEDI
             ' Only suggestions with a positive suggested amount and a zero quantity are taken, so
             ' suggestions that already carry a quantity are left out.
             .Where(New TField("SD", "Cantidad"), OperadoresFiltros.Igual, New TValue(0))
-            .Where(New TField("SD", "Sugerido"), OperadoresFiltros.MayorQue, New TValue(0))
+            .Where(New TField("SD", "Sugerido"), OperadoresFiltros.Mayor, New TValue(0))
         End With
 
         '_Query

@@ -20,13 +20,13 @@ Public Class TRep_Inv_Desp_RendXMes
         _Store_Procedure.SpName = "Rep_Inv_Desp_RendMesXEmp"
 
         '@Empresa bigint, @CEDI TCEDIPK, @Fecha_Inicio DateTime, @Fecha_Fin DateTime, @MINXLINEA Float, @USUARIO bigint
-        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Entrada)
-        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TValue(_Param.Empresa), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.CEDI), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Inicio), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.Fecha_Fin), TTipoParamSP.Input)
+        _Store_Procedure.Param(New TValue(_Param.MinutosXLinea), TTipoParamSP.Input)
         ' Unlike the daily report, this passes a set of users instead of a single one.
-        _Store_Procedure.Param(New TConjuntoString(_Param.Usuarios), TTipoParamSP.Entrada)
+        _Store_Procedure.Param(New TConjuntoString(_Param.Usuarios), TTipoParamSP.Input)
 
     End Sub
 

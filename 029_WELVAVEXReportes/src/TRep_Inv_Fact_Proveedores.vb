@@ -89,45 +89,45 @@ ByVal pParamRep As TParamRep _
                 New TFrom("Boleta_Local_Fact_Enc", "E", True) _
                 )
             .Where( _
-                New TField("E", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("E", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TValue(_Param.Empresa) _
                 )
             .Where( _
-                New TField("E", "Suc_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Suc_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Sucursales) _
                 )
             ' Rows with warehouse 0 or receipt 0 are left out, and the same rule repeats in all
             ' three queries.
             .Where( _
-                New TField("E", "Bodega_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Bodega_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-                New TField("E", "Boleta_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Boleta_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             ' The date is compared as a yyyymmdd string, so Fecha_Inicio and Fecha_Fin must use
             ' that format for the text comparison to follow calendar order. Both ends are
             ' inclusive.
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMayorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, _
                New TValue(_Param.Fecha_Inicio) _
                )
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMenorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, _
                New TValue(_Param.Fecha_Fin) _
                )
             .Where( _
-                New TField("E", "Factura_Id"), OperadoresFiltros.oMayor, _
+                New TField("E", "Factura_Id"), OperadoresFiltros.Mayor, _
                 New TValue("0") _
                 )
             .Where( _
-                New TField("E", "Prov_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Prov_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Proveedores) _
                 )
             ' Headers with a zero invoice total do not produce an invoice row.
             .Where( _
-               New TField("E", "Factura_Total"), OperadoresFiltros.odiferente_De, _
+               New TField("E", "Factura_Total"), OperadoresFiltros.Diferente, _
                New TValue(0) _
                )
         End With
@@ -135,16 +135,16 @@ ByVal pParamRep As TParamRep _
 
         ' Note amounts are negated so notes subtract from invoices when summed; a Nota_Total of
         ' 150 appears as -150.
-        Dim VNota_subtotal_Gravado As New TExpOperation(New TField("E", "Nota_Subtotal_Gravado"), OperacionExp.Multiplicacion, New TValue(-1), "Sub_Grav")
-        Dim VNota_subtotal_Exento As New TExpOperation(New TField("E", "Nota_Subtotal_Exento"), OperacionExp.Multiplicacion, New TValue(-1), "Sub_Exen")
+        Dim VNota_subtotal_Gravado As New TExpOperation(New TField("E", "Nota_Subtotal_Gravado"), OperacionExp.Mult, New TValue(-1), "Sub_Grav")
+        Dim VNota_subtotal_Exento As New TExpOperation(New TField("E", "Nota_Subtotal_Exento"), OperacionExp.Mult, New TValue(-1), "Sub_Exen")
 
-        Dim VNota_descuento_Gravado As New TExpOperation(New TField("E", "Nota_Descuento_Gravado"), OperacionExp.Multiplicacion, New TValue(-1), "Desc_Grav")
-        Dim VNota_Descuento_exento As New TExpOperation(New TField("E", "Nota_Descuento_Exento"), OperacionExp.Multiplicacion, New TValue(-1), "Desc_Exen")
+        Dim VNota_descuento_Gravado As New TExpOperation(New TField("E", "Nota_Descuento_Gravado"), OperacionExp.Mult, New TValue(-1), "Desc_Grav")
+        Dim VNota_Descuento_exento As New TExpOperation(New TField("E", "Nota_Descuento_Exento"), OperacionExp.Mult, New TValue(-1), "Desc_Exen")
 
-        Dim VNota_Impuesto As New TExpOperation(New TField("E", "Nota_Impuesto"), OperacionExp.Multiplicacion, New TValue(-1), "Imp")
-        Dim VNota_Gasto As New TExpOperation(New TField("E", "Nota_Gasto"), OperacionExp.Multiplicacion, New TValue(-1), "Gasto")
+        Dim VNota_Impuesto As New TExpOperation(New TField("E", "Nota_Impuesto"), OperacionExp.Mult, New TValue(-1), "Imp")
+        Dim VNota_Gasto As New TExpOperation(New TField("E", "Nota_Gasto"), OperacionExp.Mult, New TValue(-1), "Gasto")
 
-        Dim VNota_total As New TExpOperation(New TField("E", "Nota_Total"), OperacionExp.Multiplicacion, New TValue(-1), "Total")
+        Dim VNota_total As New TExpOperation(New TField("E", "Nota_Total"), OperacionExp.Mult, New TValue(-1), "Total")
 
         With VQuery_Nota
             .Selected( _
@@ -198,40 +198,40 @@ ByVal pParamRep As TParamRep _
                 New TFrom("Boleta_Local_Fact_Enc", "E", True) _
                 )
             .Where( _
-                New TField("E", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("E", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TValue(_Param.Empresa) _
                 )
             .Where( _
-                New TField("E", "Suc_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Suc_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Sucursales) _
                 )
             .Where( _
-                New TField("E", "Bodega_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Bodega_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-                New TField("E", "Boleta_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Boleta_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMayorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, _
                New TValue(_Param.Fecha_Inicio) _
                )
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMenorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, _
                New TValue(_Param.Fecha_Fin) _
                )
             .Where( _
-                New TField("E", "Factura_Id"), OperadoresFiltros.oMayor, _
+                New TField("E", "Factura_Id"), OperadoresFiltros.Mayor, _
                 New TValue("0") _
                 )
             .Where( _
-                New TField("E", "Prov_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Prov_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Proveedores) _
                 )
             ' Only headers with a nonzero note total produce a note row.
             .Where( _
-               New TField("E", "Nota_Total"), OperadoresFiltros.odiferente_De, _
+               New TField("E", "Nota_Total"), OperadoresFiltros.Diferente, _
                New TValue(0) _
                )
 
@@ -289,41 +289,41 @@ ByVal pParamRep As TParamRep _
                 New TFrom("Boleta_Local_Factura_Gasto", "E", True) _
                 )
             .Where( _
-                New TField("E", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("E", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TValue(_Param.Empresa) _
                 )
             .Where( _
-                New TField("E", "Suc_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Suc_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Sucursales) _
                 )
             .Where( _
-                New TField("E", "Bodega_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Bodega_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-                New TField("E", "Boleta_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Boleta_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMayorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, _
                New TValue(_Param.Fecha_Inicio) _
                )
             .Where( _
-               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.AAAAMMDD), OperadoresFiltros.oMenorOIgual, _
+               New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, _
                New TValue(_Param.Fecha_Fin) _
                )
             ' Unlike the other two queries, this compares Factura_Id numerically for "not zero"
             ' rather than "greater than".
             .Where( _
-                New TField("E", "Factura_Id"), OperadoresFiltros.odiferente_De, _
+                New TField("E", "Factura_Id"), OperadoresFiltros.Diferente, _
                 New TValue(0) _
                 )
             .Where( _
-                New TField("E", "Prov_Id"), OperadoresFiltros.oContenido_de, _
+                New TField("E", "Prov_Id"), OperadoresFiltros.En, _
                 New TConjunto(_Param.Proveedores) _
                 )
             .Where( _
-               New TField("E", "Factura_Total"), OperadoresFiltros.odiferente_De, _
+               New TField("E", "Factura_Total"), OperadoresFiltros.Diferente, _
                New TValue(0) _
                )
 
@@ -388,11 +388,11 @@ ByVal pParamRep As TParamRep _
                 New TFrom("Proveedor", "P", True) _
                 )
             .Where( _
-                New TField("P", "Emp_Id"), OperadoresFiltros.oigual, _
+                New TField("P", "Emp_Id"), OperadoresFiltros.Igual, _
                 New TField("A", "Emp_Id") _
                 )
             .Where( _
-                New TField("P", "Prov_Id"), OperadoresFiltros.oigual, _
+                New TField("P", "Prov_Id"), OperadoresFiltros.Igual, _
                 New TField("A", "Prov_Id") _
                 )
 

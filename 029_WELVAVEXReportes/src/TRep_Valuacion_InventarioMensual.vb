@@ -39,19 +39,19 @@ Public Class TRep_Valuacion_InventarioMensual
 
             ' Only company, branches and period limit this listing; no item, category or
             ' stock-level filter is added.
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._En, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Periodo_id"), OperadoresFiltros._Igual, New TValue(_Param.Periodo))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Periodo_id"), OperadoresFiltros.Igual, New TValue(_Param.Periodo))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("C", "Emp_Id"))
-            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros._Igual, New TField("C", "Articulo_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("d", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("d", "Suc_Id"))
-            .Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TField("d", "Bodega_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("d", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("d", "Suc_Id"))
+            .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("d", "Bodega_Id"))
 
             ' Rows are sorted by branch, warehouse and item names rather than by their ids.
             .OrdenBy("B", "Suc_Nombre")

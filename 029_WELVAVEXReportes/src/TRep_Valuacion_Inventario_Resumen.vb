@@ -25,7 +25,7 @@ Public Class TRep_Valuacion_Inventario_Resumen
             ' The product is taken per row before summing, so rows 10×2 and 5×4 give 40, not the
             ' average cost 7.5 times total stock 6, which would be 45.
             .Selected(New TSum(New TExpOperation(New TField("A", "Estadistica_Costo_Actual"), _
-                                                 OperacionExp._Multiplicacion, _
+                                                 OperacionExp.Mult, _
                                                  New TField("A", "Estadistica_Existencia")), _
                                "Costo_Total"))
             .Selected(New TField("A", "Periodo_Id"))
@@ -35,16 +35,16 @@ Public Class TRep_Valuacion_Inventario_Resumen
             .From(New TFrom("Sucursal", "B", True))
             .From(New TFrom("Bodega", "D", True))
 
-            .Where(New TField("A", "Emp_id"), OperadoresFiltros._Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._En, New TConjunto(_Param.Sucursales))
-            .Where(New TField("A", "Periodo_id"), OperadoresFiltros._Igual, New TValue(_Param.Periodo))
+            .Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Periodo_id"), OperadoresFiltros.Igual, New TValue(_Param.Periodo))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("B", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("B", "Suc_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
 
-            .Where(New TField("A", "Emp_Id"), OperadoresFiltros._Igual, New TField("d", "Emp_Id"))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros._Igual, New TField("d", "Suc_Id"))
-            .Where(New TField("A", "Bodega_Id"), OperadoresFiltros._Igual, New TField("d", "Bodega_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("d", "Emp_Id"))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("d", "Suc_Id"))
+            .Where(New TField("A", "Bodega_Id"), OperadoresFiltros.Igual, New TField("d", "Bodega_Id"))
 
             ' Every selected column that is not summed must be grouped, including the names inside
             ' the concatenations, or SQL rejects the query.

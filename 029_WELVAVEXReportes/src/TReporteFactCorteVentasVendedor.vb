@@ -38,7 +38,7 @@ Public Class TRepFact_CorteVentasVendedor
             .Selected(New TSum(New TField("Q1", "Factura_Impuesto"), "Impuesto"))
             ' The date goes to text and back in FechaHora format, and keeps the name
             ' Factura_Fecha that the ordering below refers to.
-            .Selected(New TStringTODate(New TDateTOString(New TField("Q1", "Factura_Fecha"), FormatoFechas.FechaHora), "Factura_Fecha"))
+            .Selected(New TStringTODate(New TDateTOString(New TField("Q1", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), "Factura_Fecha"))
             .Selected(New TField("Q1", "Tipo_Documento", "Tipo_Documento"))
             ' Each base row carries Documentos = 1, so this sum is the number of documents.
             .Selected(New TSum(New TField("Q1", "Documentos", ""), "Documentos"))
@@ -58,7 +58,7 @@ Public Class TRepFact_CorteVentasVendedor
             .Selected(New TSum(New TField("Q2", "Factura_Servicios", ""), "Factura_Servicio"))
             .Selected(New TSum(New TField("Q2", "Factura_Total"), "Total"))
             .Selected(New TSum(New TField("Q2", "Factura_Impuesto"), "Impuesto"))
-            .Selected(New TStringTODate(New TDateTOString(New TField("Q2", "Factura_Fecha"), FormatoFechas.FechaHora), "Factura_Fecha"))
+            .Selected(New TStringTODate(New TDateTOString(New TField("Q2", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), "Factura_Fecha"))
             .Selected(New TField("Q2", "Tipo_Documento", "Tipo_Documento"))
             .Selected(New TSum(New TField("Q2", "Documentos", ""), "Documentos"))
             .From(New TFrom(Generar_Query_Base("Factura_Encabezado"), "Q2"))
@@ -120,7 +120,7 @@ Public Class TRepFact_CorteVentasVendedor
                 .Selected(New TField("E", "Factura_Servicios"))
                 .Selected(New TField("E", "Factura_Total"))
                 .Selected(New TField("E", "Factura_Impuesto"))
-                .Selected(New TStringTODate(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.FechaHora), "Factura_Fecha"))
+                .Selected(New TStringTODate(New TDateTOString(New TField("E", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), "Factura_Fecha"))
                 .Selected(New TField("TD", "Tipo_Nombre", "Tipo_Documento"))
                 ' A constant 1 per document, so the outer queries can count documents by
                 ' summing it.
@@ -136,16 +136,16 @@ Public Class TRepFact_CorteVentasVendedor
                 .Where(New TField("TD", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
                 .Where(New TField("TD", "Tipo_ID"), OperadoresFiltros.Igual, New TField("E", "TipoDoc_id"))
                 .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
-                .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Documentos))
-                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
+                .Where(New TField("E", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+                .Where(New TField("E", "TipoDoc_id"), OperadoresFiltros.En, New TConjunto(_Param.Documentos))
+                .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
                 ' The end date is widened by one day with a strict less-than, so the whole
                 ' last day is included. With Fecha_Fin on the 10th, rows up to 23:59:59 on the
                 ' 10th pass and the 11th at 00:00 does not.
                 .Where(New TField("E", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
-                .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Vendedores))
+                .Where(New TField("E", "Vendedor_Id"), OperadoresFiltros.En, New TConjunto(_Param.Vendedores))
                 .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
-                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.Dentro, New TField("E", "Suc_Id"))
+                .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TField("E", "Suc_Id"))
                 .Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
                 .Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("E", "Vendedor_Id"))
 
@@ -221,7 +221,7 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             'Establecer filtro por sucursal.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             'Establecer la relación entre las tablas.
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
@@ -230,8 +230,8 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_id"))
 
             'Establecer filtro por fechas
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             'Establecer filtro artículo
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
@@ -241,7 +241,7 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
             'Establecer filtro de Facturas y Devoluciones
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Dentro, New TConjunto("1,2"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,2"))
 
         End With
 
@@ -275,7 +275,7 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
 
             'Establecer filtro por sucursal.
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Dentro, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
             'Establecer la relación entre las tablas.
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_id"))
@@ -284,8 +284,8 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TField("B", "Factura_id"))
 
             'Establecer filtro por fechas
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.MayorIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.FechaHora), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("B", "Factura_Fecha"), FormatoFechas.YYYYMMddHHmmss), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
             'Establecer filtro artículo
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_id"))
@@ -295,7 +295,7 @@ Public Class TRepFact_Series
             .Where(New TField("A", "Suc_id"), OperadoresFiltros.Igual, New TField("D", "Suc_Id"))
 
             'Establecer filtro de Facturas y Devoluciones
-            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Dentro, New TConjunto("1,2"))
+            .Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.En, New TConjunto("1,2"))
 
             ' Only the last query of the union declares an order.
             .OrdenBy("A", "Detalle_Fecha")

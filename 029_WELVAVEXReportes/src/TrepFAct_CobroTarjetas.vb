@@ -31,11 +31,11 @@ Public Class TRepFAct_CobroTarjetas
             .From(New TFrom("Sucursal", "S", True))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Sucursales))
+            .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             ' Dates are compared as AMD-formatted text, so Fecha_Inicio and Fecha_Fin must be
             ' in that format.
-            .Where(New TDateTOString(New TField("A", "Estadistica_Fecha"), FormatoFechas.AMD), OperadoresFiltros.Mayor_Igual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Estadistica_Fecha"), FormatoFechas.AMD), OperadoresFiltros.Menor_Igual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Estadistica_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Estadistica_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))

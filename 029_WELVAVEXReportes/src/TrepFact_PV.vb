@@ -29,11 +29,11 @@ Public Class TRepFact_PV
             .From(New TFrom("Bodega", "B", True))
 
             .Where(New TField("AC", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("AC", "Suc_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Sucursales))
-            .Where(New TField("AC", "Bodega_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Bodegas))
-            If Not _Param.TodosArticulos Then .Where(New TField("AC", "Articulo_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Articulos))
-            .Where(New TField("A", "Marca_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Marcas))
-            .Where(New TField("A", "Casa_Id"), OperadoresFiltros.EnList, New TConjunto(_Param.Casas))
+            .Where(New TField("AC", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AC", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
+            If Not _Param.TodosArticulos Then .Where(New TField("AC", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
+            .Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto(_Param.Marcas))
+            .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto(_Param.Casas))
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("AC", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("AC", "Articulo_Id"))

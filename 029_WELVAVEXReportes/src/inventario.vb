@@ -61,27 +61,27 @@ Public Class TRepInv_EquivalenciaMedidas
             .From(New TFrom("Categoria_Articulo", "C", True))
 
             .Where(New TField("AXB", "Emp_id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
-            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+            .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
+            .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             If Not _Param.TodosArticulos Then
-                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                .Where(New TField("AXB", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
             End If
 
             ' Codes 0 to 5 filter each warehouse row by nonzero, positive, negative, non-negative,
             ' zero or non-positive stock. Any other value applies no stock filter.
             Select Case _Param.Cantidad_Existencia
                 Case 0
-                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Diferente, New TValue(0))
                 Case 1
                     .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 2
                     .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3
-                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 4
                     .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
-                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Where(New TField("AXB", "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
             End Select
 
             ' Every join below also matches Emp_Id, which keeps rows of different companies apart.
@@ -176,7 +176,7 @@ Public Class TRepInv_SaldosConPrecio
             .From(New TFrom("Impuesto_Articulo", "A", True))
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
             .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Articulo_Id"))
-            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Distinto, New TValue(0))
+            .Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ' The query text is generated here, before its SQL is embedded in the join condition.
             .Genere_Query()
@@ -194,7 +194,7 @@ Public Class TRepInv_SaldosConPrecio
         ' dropped from the report.
         JoinImpSuc = New TJoin(TTipoJoin.Inner, "Impuesto_Sucursal", "F", True)
         JoinImpSuc.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
-        JoinImpSuc.Where(New TField("F", "Impuesto_Id"), OperadoresFiltros.In, New TConjunto(SQLImpuestoSuc.SQL))
+        JoinImpSuc.Where(New TField("F", "Impuesto_Id"), OperadoresFiltros.En, New TConjunto(SQLImpuestoSuc.SQL))
         JoinImpSuc.Where(New TField("F", "Suc_Id"), OperadoresFiltros.Igual, New TField("E", "Suc_Id"))
         JoinImpSuc.Where(New TField("F", "Impuesto_Aplica_Venta"), OperadoresFiltros.Igual, New TValue(1))
 
@@ -220,29 +220,29 @@ Public Class TRepInv_SaldosConPrecio
             ' An empty list selects every branch except Suc_Id 0. Warehouses follow the same rule
             ' below.
             If _Param.Sucursales <> "" Then
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.In, New TConjunto(_Param.Sucursales))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
             Else
-                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
 
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             .Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
 
             If _Param.Bodegas <> "" Then
-                .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.In, New TConjunto(_Param.Bodegas))
+                .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.En, New TConjunto(_Param.Bodegas))
             Else
-                .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Distinto, New TValue(0))
+                .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Diferente, New TValue(0))
             End If
 
             .Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             If Not _Param.TodosArticulos Then
                 If _Param.Articulos <> "" Then
-                    .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.In, New TConjunto(_Param.Articulos))
+                    .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(_Param.Articulos))
                 Else
-                    .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MenorIgual, New TValue(""))
+                    .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MenorOIgual, New TValue(""))
                 End If
             Else
-                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MayorIgual, New TValue(""))
+                .Where(New TField("C", "Articulo_Id"), OperadoresFiltros.MayorOIgual, New TValue(""))
             End If
 
             .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
@@ -260,17 +260,17 @@ Public Class TRepInv_SaldosConPrecio
             ' any other value applies no filter.
             Select Case _Param.Cantidad_Existencia
                 Case 0
-                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Distinto, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Diferente, New TValue(0))
                 Case 1
                     .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Mayor, New TValue(0))
                 Case 2
                     .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
                 Case 3
-                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MayorIgual, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 4
                     .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5
-                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MenorIgual, New TValue(0))
+                    .Where(New TField("E", "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
             End Select
 
             .OrdenBy("A", "Suc_Nombre", TipoOrden.Ascendente)

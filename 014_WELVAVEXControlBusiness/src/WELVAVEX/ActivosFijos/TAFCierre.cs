@@ -13,7 +13,7 @@ namespace WELVAVEX.ActivosFijos
         {
             TRegAFCierre pedido = Cols;
             System.DateTime fecha = new System.DateTime(1900, 1, 1);
-            if (Consultar("ObtenerUltimaFechaCierre", smt => smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pedido.Empresa))))
+            if (Consultar("ObtenerUltimaFechaCierre", smt => smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pedido.Empresa))))
                 foreach (TRegAFCierre cierre in ColsList)
                     if (new System.DateTime(cierre.Ano, cierre.Mes, 1) > fecha) fecha = new System.DateTime(cierre.Ano, cierre.Mes, 1);
             pedido.Fecha = fecha;

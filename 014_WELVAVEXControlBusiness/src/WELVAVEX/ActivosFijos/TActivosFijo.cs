@@ -13,8 +13,8 @@ namespace WELVAVEX.ActivosFijos
         {
             return Consultar("ListKey_String", smt =>
             {
-                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros._igual_, new TValue(Cols.id_empresa));
-                smt.Where(new TField("A", "Num_Anterior"), OperadoresFiltros._igual_, new TValue(Cols.Num_Anterior));
+                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros.Igual, new TValue(Cols.id_empresa));
+                smt.Where(new TField("A", "Num_Anterior"), OperadoresFiltros.Igual, new TValue(Cols.Num_Anterior));
             });
         }
     }

@@ -12,7 +12,7 @@ namespace WELVAVEX.ActivosFijos
         /// <summary>The classes of pParam.Empresa; empty when there are none.</summary>
         public List<TREG_Clase> Lista_Web(ParamFilter pParam)
         {
-            return Consultar("Lista_Web", smt => smt.Where(new TField("A", "id_empresa"), OperadoresFiltros._igual_, new TValue(pParam.Empresa)))
+            return Consultar("Lista_Web", smt => smt.Where(new TField("A", "id_empresa"), OperadoresFiltros.Igual, new TValue(pParam.Empresa)))
                 ? ColsList : new List<TREG_Clase>();
         }
     }

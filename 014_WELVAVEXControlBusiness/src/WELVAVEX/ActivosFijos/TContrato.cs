@@ -22,7 +22,7 @@ namespace WELVAVEX.ActivosFijos
         /// <summary>The contracts of company pEmp_Id; empty when there are none.</summary>
         public List<TREG_Contratos> Lista_Web(int pEmp_Id)
         {
-            return Consultar("Lista_Web", smt => smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmp_Id)))
+            return Consultar("Lista_Web", smt => smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmp_Id)))
                 ? ColsList : new List<TREG_Contratos>();
         }
 
@@ -62,10 +62,10 @@ namespace WELVAVEX.ActivosFijos
         {
             return Consultar("GetFiles", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("A", "Contrato_id"), OperadoresFiltros._igual_, new TValue(Cols.Contrato_id));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("A", "Contrato_id"), OperadoresFiltros.Igual, new TValue(Cols.Contrato_id));
                 if (Cols.Activo_id > 0)
-                    smt.Where(new TField("A", "Activo_id"), OperadoresFiltros._igual_, new TValue(Cols.Activo_id));
+                    smt.Where(new TField("A", "Activo_id"), OperadoresFiltros.Igual, new TValue(Cols.Activo_id));
             });
         }
     }

@@ -20,8 +20,8 @@ namespace WELVAVEX.ActivosFijos
             TContratoDetalle otro = new TContratoDetalle(_Transaccion.Conexion);
             return otro.Consultar("ExisteActivo", smt =>
             {
-                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Num_Anterior"), OperadoresFiltros._igual_, new TValue(pNum_Anterior));
+                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Num_Anterior"), OperadoresFiltros.Igual, new TValue(pNum_Anterior));
             });
         }
 

@@ -25,7 +25,7 @@ namespace WELVAVEX.ActivosFijos
         /// <summary>The company whose legal id is pCedula; when there is none, a record whose MsgError tells why.</summary>
         public TRegEmpresasActivos Consultar_X_Cedula(string pCedula)
         {
-            return Consultar("Consultar_X_Cedula", smt => smt.Where(new TField("A", "Cedula_juridica"), OperadoresFiltros._igual_, new TValue(pCedula)))
+            return Consultar("Consultar_X_Cedula", smt => smt.Where(new TField("A", "Cedula_juridica"), OperadoresFiltros.Igual, new TValue(pCedula)))
                 ? Cols : new TRegEmpresasActivos { Cedula_juridica = pCedula, MsgError = MsgError };
         }
     }

@@ -14,8 +14,8 @@ namespace WELVAVEX.ActivosFijos
         {
             return Consultar("Lista_Web", smt =>
             {
-                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros._igual_, new TValue(Cols.id_empresa));
-                smt.Where(new TField("A", "id_tipo"), OperadoresFiltros._igual_, new TValue(Cols.id_tipo));
+                smt.Where(new TField("A", "id_empresa"), OperadoresFiltros.Igual, new TValue(Cols.id_empresa));
+                smt.Where(new TField("A", "id_tipo"), OperadoresFiltros.Igual, new TValue(Cols.id_tipo));
             }) ? ColsList : new List<TREG_SubTipoActivo>();
         }
     }

@@ -14,8 +14,8 @@ namespace WELVAVEX.ActivosFijos
         {
             return Consultar("Lista_Web", smt =>
             {
-                smt.Where(new TField("A", "Id_Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Id_Empresa));
-                smt.Where(new TField("A", "Id_Clase"), OperadoresFiltros._igual_, new TValue(Cols.Id_Clase));
+                smt.Where(new TField("A", "Id_Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Id_Empresa));
+                smt.Where(new TField("A", "Id_Clase"), OperadoresFiltros.Igual, new TValue(Cols.Id_Clase));
             }) ? ColsList : new List<TREG_TipoActivo>();
         }
     }

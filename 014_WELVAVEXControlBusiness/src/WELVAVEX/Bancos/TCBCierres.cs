@@ -15,8 +15,8 @@ namespace WELVAVEX.Bancos
             System.DateTime fecha = new System.DateTime(1900, 1, 1);
             if (Consultar("ObtenerUltimaFechaCierre", smt =>
             {
-                smt.Where(new TField("A", "empresa"), OperadoresFiltros._igual_, new TValue(pedido.empresa));
-                smt.Where(new TField("A", "tipo"), OperadoresFiltros._igual_, new TValue(pedido.tipo));
+                smt.Where(new TField("A", "empresa"), OperadoresFiltros.Igual, new TValue(pedido.empresa));
+                smt.Where(new TField("A", "tipo"), OperadoresFiltros.Igual, new TValue(pedido.tipo));
             }))
                 foreach (TRegCierres cierre in ColsList)
                     if (cierre.fecha > fecha) fecha = cierre.fecha;

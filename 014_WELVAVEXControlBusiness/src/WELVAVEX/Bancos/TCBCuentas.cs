@@ -13,8 +13,8 @@ namespace WELVAVEX.Bancos
         {
             return Consultar("ListKeyMon", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("A", "Moneda"), OperadoresFiltros._igual_, new TValue(Cols.Moneda));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("A", "Moneda"), OperadoresFiltros.Igual, new TValue(Cols.Moneda));
             });
         }
     }

@@ -12,7 +12,7 @@ namespace WELVAVEX.Contabilidad
             {
                 TDelete smt = new TDelete(_Transaccion.Conexion);
                 smt.Table = _Tabla;
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
                 return smt.Execute() || Fallo(smt.MSG_Error, "EliminarEmpresa");
             }
             catch (Exception ex)

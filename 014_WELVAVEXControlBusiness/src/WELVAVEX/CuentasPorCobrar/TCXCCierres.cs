@@ -23,8 +23,8 @@ namespace WELVAVEX.CuentasPorCobrar
             DateTime fecha = new DateTime(1900, 1, 1);
             if (!Consultar("Ultima_Fecha_Cierre", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Tipo"), OperadoresFiltros._igual_, new TValue(pTipo));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pTipo));
             }))
                 return fecha;
             foreach (TRegCXCCierres cierre in ColsList)

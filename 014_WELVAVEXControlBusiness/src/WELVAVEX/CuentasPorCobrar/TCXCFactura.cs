@@ -30,7 +30,7 @@ namespace WELVAVEX.CuentasPorCobrar
             TQuery smt = new TQuery(_Transaccion.Conexion);
             smt.Selected(new TField("A", "Numero"));
             smt.From(new TFrom(_Tabla, "A", true));
-            smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
+            smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
             if (!smt.Open())
                 throw new Exception(smt.MSG_Error);
             long mayor = 0, numero;

@@ -15,8 +15,8 @@ namespace WELVAVEX.CuentasPorPagar
             System.DateTime fecha = new System.DateTime(1900, 1, 1);
             if (Consultar("ObtenerUltimaFechaCierre", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pedido.Empresa));
-                smt.Where(new TField("A", "Tipo"), OperadoresFiltros._igual_, new TValue(pedido.Tipo));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pedido.Empresa));
+                smt.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pedido.Tipo));
             }))
                 foreach (TRegCXPCierres cierre in ColsList)
                     if (cierre.Fecha > fecha) fecha = cierre.Fecha;

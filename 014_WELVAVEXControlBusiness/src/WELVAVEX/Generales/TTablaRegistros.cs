@@ -73,11 +73,11 @@ namespace WELVAVEX.Generales
             foreach (string llave in _Llaves)
             {
                 if (pSmt is TQuery)
-                    ((TQuery)pSmt).Where(new TField("A", llave), OperadoresFiltros._igual_, new TValue(Valor(llave)));
+                    ((TQuery)pSmt).Where(new TField("A", llave), OperadoresFiltros.Igual, new TValue(Valor(llave)));
                 else if (pSmt is TUpdate)
-                    ((TUpdate)pSmt).Where(new TField(llave), OperadoresFiltros._igual_, new TValue(Valor(llave)));
+                    ((TUpdate)pSmt).Where(new TField(llave), OperadoresFiltros.Igual, new TValue(Valor(llave)));
                 else
-                    ((TDelete)pSmt).Where(new TField(llave), OperadoresFiltros._igual_, new TValue(Valor(llave)));
+                    ((TDelete)pSmt).Where(new TField(llave), OperadoresFiltros.Igual, new TValue(Valor(llave)));
             }
         }
 
@@ -160,7 +160,7 @@ namespace WELVAVEX.Generales
                     PropertyInfo columna;
                     object valor = filtro.GetValue(pParam);
                     if (!columnas.TryGetValue(filtro.Name, out columna) || !Usado(valor)) continue;
-                    smt.Where(new TField("A", columna.Name), OperadoresFiltros._igual_, new TValue(valor));
+                    smt.Where(new TField("A", columna.Name), OperadoresFiltros.Igual, new TValue(valor));
                 }
             });
         }
@@ -226,7 +226,7 @@ namespace WELVAVEX.Generales
             smt.Selected(new TMax(new TField("A", pCampo), "Maximo"));
             smt.From(new TFrom(_Tabla, "A", true));
             foreach (string campo in pGrupo)
-                smt.Where(new TField("A", campo), OperadoresFiltros._igual_, new TValue(Valor(campo)));
+                smt.Where(new TField("A", campo), OperadoresFiltros.Igual, new TValue(Valor(campo)));
             if (!smt.Open())
                 throw new Exception(smt.MSG_Error);
             object maximo = smt.Data.Rows.Count > 0 ? smt.Data.Rows[0][0] : DBNull.Value;
@@ -246,7 +246,7 @@ namespace WELVAVEX.Generales
                 TDelete smt = new TDelete(_Transaccion.Conexion);
                 smt.Table = _Tabla;
                 foreach (string campo in pCampos)
-                    smt.Where(new TField(campo), OperadoresFiltros._igual_, new TValue(Valor(campo)));
+                    smt.Where(new TField(campo), OperadoresFiltros.Igual, new TValue(Valor(campo)));
                 smt.Where(new TField(pCampoLista), OperadoresFiltros.En, new TConjunto(string.Join(",", numeros)));
                 return smt.Execute() || Fallo(smt.MSG_Error, pOrigen);
             }
@@ -264,7 +264,7 @@ namespace WELVAVEX.Generales
                 TStoreProcedure smt = new TStoreProcedure(_Transaccion.Conexion);
                 smt.SpName = pNombre;
                 foreach (object valor in pValores)
-                    smt.Param(new TValue(valor), TTipoParamSP._Entrada_);
+                    smt.Param(new TValue(valor), TTipoParamSP.Input);
                 return smt.Execute() || Fallo(smt.MSG_Error, pOrigen);
             }
             catch (Exception ex)

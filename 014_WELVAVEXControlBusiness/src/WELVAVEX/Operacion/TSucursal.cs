@@ -42,8 +42,8 @@ namespace WELVAVEX.Operacion
                 foreach (string campo in new[] { "Emp_Id", "Suc_Id", "Suc_Nombre", "Cadena_Id", "Nivel1_Id", "Nivel2_Id", "Nivel3_Id", "Zona_Id", "TipoSucursal_Id", "Suc_Activo", "Suc_Cedi" })
                     smt.Selected(new TField("A", campo));
                 smt.From(new TFrom("Sucursal", "A", true));
-                if (pEmp_Id > 0) smt.Where(new TField("A", "Emp_Id"), OperadoresFiltros._igual_, new TValue(pEmp_Id));
-                if (pSuc_Id > 0) smt.Where(new TField("A", "Suc_Id"), OperadoresFiltros._igual_, new TValue(pSuc_Id));
+                if (pEmp_Id > 0) smt.Where(new TField("A", "Emp_Id"), OperadoresFiltros.Igual, new TValue(pEmp_Id));
+                if (pSuc_Id > 0) smt.Where(new TField("A", "Suc_Id"), OperadoresFiltros.Igual, new TValue(pSuc_Id));
                 ColsList = new List<TRegSucursal>();
                 if (!smt.Open())
                 {

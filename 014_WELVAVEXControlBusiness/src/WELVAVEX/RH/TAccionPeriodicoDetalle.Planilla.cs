@@ -11,10 +11,10 @@ namespace WELVAVEX.RH
         {
             return Consultar("ListarDias", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                smt.Where(new TField("A", "Numero"), OperadoresFiltros._igual_, new TValue(Cols.Numero));
-                smt.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue(Cols.Estado));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                smt.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(Cols.Numero));
+                smt.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(Cols.Estado));
             });
         }
 
@@ -29,20 +29,20 @@ namespace WELVAVEX.RH
                 TQuery encabezado = new TQuery(_Transaccion.Conexion);
                 encabezado.Selected(new TField("A", "Numero"));
                 encabezado.From(new TFrom("RH_AccionPeriodicoEncabezado", "A", true));
-                encabezado.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                encabezado.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                encabezado.Where(new TField("A", "Numero"), OperadoresFiltros._igual_, new TValue(pNumero));
-                encabezado.Where(new TField("A", "Tipo"), OperadoresFiltros._igual_, new TValue(pTipo));
+                encabezado.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                encabezado.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                encabezado.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(pNumero));
+                encabezado.Where(new TField("A", "Tipo"), OperadoresFiltros.Igual, new TValue(pTipo));
                 if (!encabezado.Open())
                     return Fallo(encabezado.MSG_Error, "EliminarAccionPDetaLigue");
                 if (encabezado.Data.Rows.Count == 0)
                     return true;
                 TDelete smt = new TDelete(_Transaccion.Conexion);
                 smt.Table = _Tabla;
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                smt.Where(new TField("Numero"), OperadoresFiltros._igual_, new TValue(pNumero));
-                smt.Where(new TField("Estado"), OperadoresFiltros._igual_, new TValue(pEstado));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                smt.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(pNumero));
+                smt.Where(new TField("Estado"), OperadoresFiltros.Igual, new TValue(pEstado));
                 return smt.Execute() || Fallo(smt.MSG_Error, "EliminarAccionPDetaLigue");
             }
             catch (Exception ex)

@@ -39,8 +39,8 @@ namespace WELVAVEX.RH
         {
             return Consultar("ListarPorEstadoDistintoDe", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Numero"), OperadoresFiltros._igual_, new TValue(pNumero));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(pNumero));
                 smt.Where(new TField("A", "Estado"), OperadoresFiltros.Diferente, new TValue(pEstado));
             });
         }
@@ -52,11 +52,11 @@ namespace WELVAVEX.RH
             {
                 TDelete smt = new TDelete(_Transaccion.Conexion);
                 smt.Table = _Tabla;
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                smt.Where(new TField("Numero"), OperadoresFiltros._igual_, new TValue(pNumero));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                smt.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(pNumero));
                 if (pIdDetalle > 0)
-                    smt.Where(new TField("IdDetalle"), OperadoresFiltros._igual_, new TValue(pIdDetalle));
+                    smt.Where(new TField("IdDetalle"), OperadoresFiltros.Igual, new TValue(pIdDetalle));
                 return smt.Execute() || Fallo(smt.MSG_Error, "Eliminar");
             }
             catch (Exception ex)
@@ -74,10 +74,10 @@ namespace WELVAVEX.RH
                 smt.Table = _Tabla;
                 smt.SetValue("Estado", new TValue(Cols.Estado));
                 smt.SetValue("Usuario_Modifica", new TValue(Cols.Usuario_Modifica));
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                smt.Where(new TField("Numero"), OperadoresFiltros._igual_, new TValue(Cols.Numero));
-                smt.Where(new TField("Estado"), OperadoresFiltros._igual_, new TValue(Cols.EstadoAct));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                smt.Where(new TField("Numero"), OperadoresFiltros.Igual, new TValue(Cols.Numero));
+                smt.Where(new TField("Estado"), OperadoresFiltros.Igual, new TValue(Cols.EstadoAct));
                 return smt.Execute() || Fallo(smt.MSG_Error, "AnularGral");
             }
             catch (Exception ex)

@@ -31,8 +31,8 @@ namespace WELVAVEX.RH
         {
             return Consultar("ConsultaEncabezadoAccionPersonal", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Numero"), OperadoresFiltros._igual_, new TValue(pNumero));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Numero"), OperadoresFiltros.Igual, new TValue(pNumero));
             });
         }
 
@@ -41,9 +41,9 @@ namespace WELVAVEX.RH
         {
             return Consultar("ListarPorTipoAccion", smt =>
             {
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Estado"), OperadoresFiltros._igual_, new TValue(pEstado));
-                smt.Where(new TField("A", "TipoAccion"), OperadoresFiltros._igual_, new TValue(pTipoAccion));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(pEstado));
+                smt.Where(new TField("A", "TipoAccion"), OperadoresFiltros.Igual, new TValue(pTipoAccion));
             });
         }
 
@@ -96,9 +96,9 @@ namespace WELVAVEX.RH
                 TQuery smt = new TQuery(_Transaccion.Conexion);
                 smt.Selected(new TField("A", "Numero"));
                 smt.From(new TFrom(_Tabla, "A", true));
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(propio.Empresa));
-                smt.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(propio.Empleado));
-                smt.Where(new TField("A", "TipoAccion"), OperadoresFiltros._igual_, new TValue(propio.TipoAccion));
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(propio.Empresa));
+                smt.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(propio.Empleado));
+                smt.Where(new TField("A", "TipoAccion"), OperadoresFiltros.Igual, new TValue(propio.TipoAccion));
                 smt.Where(new TField("A", "Numero"), OperadoresFiltros.Diferente, new TValue(propio.Numero));
                 smt.Where(new TField("A", "Estado"), OperadoresFiltros.Diferente, new TValue("N"));
                 smt.Where(new TField("A", "Desde"), OperadoresFiltros.MenorOIgual, new TValue(propio.Hasta));

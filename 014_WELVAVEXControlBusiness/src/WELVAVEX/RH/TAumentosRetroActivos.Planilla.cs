@@ -12,9 +12,9 @@ namespace WELVAVEX.RH
             {
                 TDelete smt = new TDelete(_Transaccion.Conexion);
                 smt.Table = _Tabla;
-                smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-                smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
-                smt.Where(new TField("NumeroAP"), OperadoresFiltros._igual_, new TValue(Cols.NumeroAP));
+                smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+                smt.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
+                smt.Where(new TField("NumeroAP"), OperadoresFiltros.Igual, new TValue(Cols.NumeroAP));
                 return smt.Execute() || Fallo(smt.MSG_Error, "EliminarEmpleadoNumeroAP");
             }
             catch (Exception ex)

@@ -14,8 +14,8 @@ namespace WELVAVEX.RH
             if (Cols.Linea != -1) return base.Eliminar();
             TDelete smt = new TDelete(_Transaccion.Conexion);
             smt.Table = _Tabla;
-            smt.Where(new TField("Empresa"), OperadoresFiltros._igual_, new TValue(Cols.Empresa));
-            smt.Where(new TField("Empleado"), OperadoresFiltros._igual_, new TValue(Cols.Empleado));
+            smt.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(Cols.Empresa));
+            smt.Where(new TField("Empleado"), OperadoresFiltros.Igual, new TValue(Cols.Empleado));
             return smt.Execute() || Fallo(smt.MSG_Error, "Eliminar");
         }
     }

@@ -16,7 +16,7 @@ namespace WELVAVEX.RH
         {
             return Consultar("ConsultarDetalleEmpleadoEstado", smt =>
             {
-                TJoin accion = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AP");
+                TJoin accion = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AP");
                 accion.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
                 accion.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
                 accion.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TField("A", "Numero"));

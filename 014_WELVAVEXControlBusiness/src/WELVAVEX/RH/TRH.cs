@@ -81,8 +81,8 @@ namespace WELVAVEX.RH
             foreach (string campo in pCampos)
                 smt.Selected(new TField("A", campo));
             smt.From(new TFrom("PL_Empleados", "A", true));
-            smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-            smt.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
+            smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+            smt.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
             if (!smt.Open())
                 throw new Exception(smt.MSG_Error);
             return smt.Data.Rows.Count > 0 ? smt.Data.Rows[0] : null;
@@ -131,16 +131,16 @@ namespace WELVAVEX.RH
                 salario.cols = new TRegEmpleado { Empresa = pEmpresa, Empleado = pEmpleado, SalarioBase = nuevo, SalDia = Math.Round(nuevo / (decimal)jornada.Cols.DiasPeriodo, 3), SalHora = Math.Round(nuevo / (decimal)jornada.Cols.HorasPeriodo, 3), Salario_Base_Extranjera = extranjera, Usuario_Modifica = pUsuario };
                 if (!salario.ActualizarSalario()) return Fallo(salario.MsgError);
 
-                TJoin pagada = new TJoin(TTipoJoin.InnerJoin, "pl_TipoPlanillaHisto", "H");
-                pagada.Where(new TField("H", "empresa"), OperadoresFiltros._igual_, new TField("S", "empresa"));
-                pagada.Where(new TField("H", "TipoPlanilla"), OperadoresFiltros._igual_, new TField("S", "TipoPlanilla"));
-                pagada.Where(new TField("H", "NumNomina"), OperadoresFiltros._igual_, new TField("S", "NumNomina"));
-                TJoin parametros = new TJoin(TTipoJoin.InnerJoin, "PL_ParametrosPlanilla", "P");
-                parametros.Where(new TField("P", "Empresa"), OperadoresFiltros._igual_, new TField("S", "empresa"));
-                parametros.Where(new TField("P", "Ordinario"), OperadoresFiltros._igual_, new TField("S", "IngresoDeduccion"));
-                TJoin abierta = new TJoin(TTipoJoin.InnerJoin, "PL_TipoPlanilla", "T");
-                abierta.Where(new TField("T", "empresa"), OperadoresFiltros._igual_, new TField("S", "empresa"));
-                abierta.Where(new TField("T", "tipoplanilla"), OperadoresFiltros._igual_, new TField("S", "TipoPlanilla"));
+                TJoin pagada = new TJoin(TTipoJoin.Inner, "pl_TipoPlanillaHisto", "H");
+                pagada.Where(new TField("H", "empresa"), OperadoresFiltros.Igual, new TField("S", "empresa"));
+                pagada.Where(new TField("H", "TipoPlanilla"), OperadoresFiltros.Igual, new TField("S", "TipoPlanilla"));
+                pagada.Where(new TField("H", "NumNomina"), OperadoresFiltros.Igual, new TField("S", "NumNomina"));
+                TJoin parametros = new TJoin(TTipoJoin.Inner, "PL_ParametrosPlanilla", "P");
+                parametros.Where(new TField("P", "Empresa"), OperadoresFiltros.Igual, new TField("S", "empresa"));
+                parametros.Where(new TField("P", "Ordinario"), OperadoresFiltros.Igual, new TField("S", "IngresoDeduccion"));
+                TJoin abierta = new TJoin(TTipoJoin.Inner, "PL_TipoPlanilla", "T");
+                abierta.Where(new TField("T", "empresa"), OperadoresFiltros.Igual, new TField("S", "empresa"));
+                abierta.Where(new TField("T", "tipoplanilla"), OperadoresFiltros.Igual, new TField("S", "TipoPlanilla"));
                 TQuery lineas = new TQuery(_Transaccion.Conexion);
                 lineas.Selected(new TField("S", "NumNomina"));
                 lineas.Selected(new TField("S", "IngresoDeduccion"));
@@ -151,11 +151,11 @@ namespace WELVAVEX.RH
                 lineas.From(pagada);
                 lineas.From(parametros);
                 lineas.From(abierta);
-                lineas.Where(new TField("S", "empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                lineas.Where(new TField("S", "empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                lineas.Where(new TField("S", "TipoPlanilla"), OperadoresFiltros._igual_, new TValue(tipoPlanilla));
-                lineas.Where(new TField("S", "Tipo"), OperadoresFiltros._igual_, new TValue("I"));
-                lineas.Where(new TField("H", "Desde"), OperadoresFiltros._igual_mayor_que_, new TValue(pDesde.Date));
+                lineas.Where(new TField("S", "empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                lineas.Where(new TField("S", "empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                lineas.Where(new TField("S", "TipoPlanilla"), OperadoresFiltros.Igual, new TValue(tipoPlanilla));
+                lineas.Where(new TField("S", "Tipo"), OperadoresFiltros.Igual, new TValue("I"));
+                lineas.Where(new TField("H", "Desde"), OperadoresFiltros.MayorOIgual, new TValue(pDesde.Date));
                 if (!lineas.Open()) return Fallo(lineas.MSG_Error);
                 foreach (DataRow linea in lineas.Data.Rows)
                 {
@@ -204,12 +204,12 @@ namespace WELVAVEX.RH
                 smt.Selected(new TField("A", "Ingresos_Moneda_Extranjera"));
                 smt.Selected(new TField("A", "DiasLaborados"));
                 smt.From(new TFrom("Pl_LibroSalarios", "A", true));
-                smt.Where(new TField("A", "Empresa"), OperadoresFiltros._igual_, new TValue(pEmpresa));
-                smt.Where(new TField("A", "Empleado"), OperadoresFiltros._igual_, new TValue(pEmpleado));
-                smt.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros._igual_mayor_que_, new TValue(inicio.Year * 100 + inicio.Month));
-                smt.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros._menor_o_igual_que_, new TValue(pFecha.Year * 100 + pFecha.Month));
-                smt.OrdenBy("A", "Ano", TipoOrden._Asc);
-                smt.OrdenBy("A", "Mes", TipoOrden._Asc);
+                smt.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(pEmpresa));
+                smt.Where(new TField("A", "Empleado"), OperadoresFiltros.Igual, new TValue(pEmpleado));
+                smt.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros.MayorOIgual, new TValue(inicio.Year * 100 + inicio.Month));
+                smt.Where(new TField("", "Ano * 100 + Mes"), OperadoresFiltros.MenorOIgual, new TValue(pFecha.Year * 100 + pFecha.Month));
+                smt.OrdenBy("A", "Ano", TipoOrden.Ascendente);
+                smt.OrdenBy("A", "Mes", TipoOrden.Ascendente);
                 if (!smt.Open()) return FalloLiquidacion(smt.MSG_Error);
                 if (smt.Data.Rows.Count == 0) return FalloLiquidacion("No hay datos por mostrar");
                 foreach (DataRow mes in smt.Data.Rows)
@@ -224,9 +224,9 @@ namespace WELVAVEX.RH
                 rango.Selected(new TField("A", "Valor"));
                 rango.Selected(new TField("A", "BasePromedioDias"));
                 rango.From(new TFrom("PL_TablaLiquidacion", "A", true));
-                rango.Where(new TField("A", "Desde"), OperadoresFiltros._menor_o_igual_que_, new TValue(dias));
-                rango.Where(new TField("A", "Hasta"), OperadoresFiltros._igual_mayor_que_, new TValue(dias));
-                rango.OrdenBy("A", "Tipo", TipoOrden._Asc);
+                rango.Where(new TField("A", "Desde"), OperadoresFiltros.MenorOIgual, new TValue(dias));
+                rango.Where(new TField("A", "Hasta"), OperadoresFiltros.MayorOIgual, new TValue(dias));
+                rango.OrdenBy("A", "Tipo", TipoOrden.Ascendente);
                 if (!rango.Open()) return FalloLiquidacion(rango.MSG_Error);
                 decimal valor = rango.Data.Rows.Count > 0 ? Convert.ToDecimal(rango.Data.Rows[0]["Valor"]) : 0;
                 int meses = rango.Data.Rows.Count > 0 ? (int)(Convert.ToDecimal(rango.Data.Rows[0]["BasePromedioDias"]) / 30) : 0;

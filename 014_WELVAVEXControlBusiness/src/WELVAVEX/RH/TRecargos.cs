@@ -13,7 +13,7 @@ namespace WELVAVEX.RH
         {
             return Consultar("ConsultarDetalleRecargoPorEstado", smt =>
             {
-                TJoin accion = new TJoin(TTipoJoin.Inner_Join, "RH_AccionPersonal", "AP");
+                TJoin accion = new TJoin(TTipoJoin.Inner, "RH_AccionPersonal", "AP");
                 accion.Where(new TField("AP", "empresa"), OperadoresFiltros.Igual, new TField("A", "empresa"));
                 accion.Where(new TField("AP", "empleado"), OperadoresFiltros.Igual, new TField("A", "empleado"));
                 accion.Where(new TField("AP", "Numero"), OperadoresFiltros.Igual, new TField("A", "numero"));

@@ -29,37 +29,37 @@ namespace WELVAVEX.ControlBusiness
         {
             try
             {
-                TJoin joinArea = new TJoin(TTipoJoin.LeftOuter, "pl_Areas", "A");
+                TJoin joinArea = new TJoin(TTipoJoin.Left, "pl_Areas", "A");
                 joinArea.Where(new TField("A", "id"), OperadoresFiltros.Igual, new TField("I", "Area"));
 
-                TJoin joinDepto = new TJoin(TTipoJoin.LeftOuter, "pl_departamentos", "D");
+                TJoin joinDepto = new TJoin(TTipoJoin.Left, "pl_departamentos", "D");
                 joinDepto.Where(new TField("D", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 joinDepto.Where(new TField("D", "id"), OperadoresFiltros.Igual, new TField("I", "Depto"));
 
-                TJoin joinSeccion = new TJoin(TTipoJoin.LeftOuter, "pl_secciones", "S");
+                TJoin joinSeccion = new TJoin(TTipoJoin.Left, "pl_secciones", "S");
                 joinSeccion.Where(new TField("S", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 joinSeccion.Where(new TField("S", "id"), OperadoresFiltros.Igual, new TField("I", "Seccion"));
 
-                TJoin joinOficina = new TJoin(TTipoJoin.LeftOuter, "pl_oficinas", "O");
+                TJoin joinOficina = new TJoin(TTipoJoin.Left, "pl_oficinas", "O");
                 joinOficina.Where(new TField("O", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 joinOficina.Where(new TField("O", "id"), OperadoresFiltros.Igual, new TField("I", "oficina"));
 
-                TJoin joinPuesto = new TJoin(TTipoJoin.LeftOuter, "pl_puestos", "P");
+                TJoin joinPuesto = new TJoin(TTipoJoin.Left, "pl_puestos", "P");
                 joinPuesto.Where(new TField("P", "id"), OperadoresFiltros.Igual, new TField("I", "puesto"));
 
-                TJoin joinCategoria = new TJoin(TTipoJoin.LeftOuter, "pl_categoria", "C");
+                TJoin joinCategoria = new TJoin(TTipoJoin.Left, "pl_categoria", "C");
                 joinCategoria.Where(new TField("C", "id"), OperadoresFiltros.Igual, new TField("I", "categoria"));
 
                 // Left outer joins keep the employee row when a lookup is missing; its null
                 // description is taken as empty below.
-                TJoin joinTipoPlanilla = new TJoin(TTipoJoin.LeftOuter, "PL_TipoPlanilla", "T");
+                TJoin joinTipoPlanilla = new TJoin(TTipoJoin.Left, "PL_TipoPlanilla", "T");
                 joinTipoPlanilla.Where(new TField("T", "empresa"), OperadoresFiltros.Igual, new TField("I", "empresa"));
                 joinTipoPlanilla.Where(new TField("T", "tipoplanilla"), OperadoresFiltros.Igual, new TField("I", "TipoPlanilla"));
 
-                TJoin joinJornada = new TJoin(TTipoJoin.LeftOuter, "PL_TipoJornada", "J");
+                TJoin joinJornada = new TJoin(TTipoJoin.Left, "PL_TipoJornada", "J");
                 joinJornada.Where(new TField("J", "id"), OperadoresFiltros.Igual, new TField("I", "TipoJornada"));
 
-                TJoin joinEmpresa = new TJoin(TTipoJoin.LeftOuter, "Empresas", "EM");
+                TJoin joinEmpresa = new TJoin(TTipoJoin.Left, "Empresas", "EM");
                 joinEmpresa.Where(new TField("EM", "id"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
 
                 TQuery qry = new TQuery(_Transaccion.Conexion);
