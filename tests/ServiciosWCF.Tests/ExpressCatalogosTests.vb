@@ -53,7 +53,7 @@ Public Class ExpressCatalogosTests
         Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
         Dim del As New TDelete(t.Conexion)
         del.Table = "Exp_Subzona_Entrega"
-        del.Where(New TField("Emp_id"), 0, New TValue(19053))
+        del.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(19053))
         del.Execute()
         t.Conexion.Close()
 

@@ -125,9 +125,9 @@ Public Class ExpressTests
             Dim q As New TQuery(t.Conexion)
             q.Selected(New TField("A", "Ubicacion_Id"))
             q.From(New TFrom("Exp_Orden_Encabezado_Par", "A"))
-            q.Where(New TField("A", "Emp_Id"), 0, New TValue(EmpOrden))
-            q.Where(New TField("A", "CC_Id"), 0, New TValue(ccId))
-            q.Where(New TField("A", "Orden_Id"), 0, New TValue(respuesta.Orden_Id))
+            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(EmpOrden))
+            q.Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TValue(ccId))
+            q.Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(respuesta.Orden_Id))
             Assert.True(q.Open(), q.MSG_Error)
             t.Conexion.Close()
             Assert.Equal("EC0000000000733", CStr(q.Data.Rows(0)("Ubicacion_Id")))
@@ -148,8 +148,8 @@ Public Class ExpressTests
             Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
             For Each tabla In {"Seg_Sucursal_x_Usuario", "Seg_Sucursal_x_Rol"}
                 Dim del As New TDelete(t.Conexion) With {.Table = tabla}
-                del.Where(New TField("Emp_Id"), 0, New TValue(EmpOrden))
-                del.Where(New TField("Suc_Id"), 0, New TValue(sucursalId))
+                del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(EmpOrden))
+                del.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(sucursalId))
                 Assert.True(del.Execute(), del.MSG_Error)
             Next
             t.Conexion.Close()
