@@ -84,8 +84,8 @@ Public Class TAXSBitacoraPrecio
             SQLBitacora.Selected(New TField("A", "Bitacora_Fecha_Reversion"))
             SQLBitacora.Selected(New TField("A", "Bitacora_Usuario_Reversion"))
             SQLBitacora.From(New TFrom("AXS_Bitacora_Precio_Encabezado", "A", True))
-            SQLBitacora.Where("A", "Bitacora_Id", TOperadorComparacion.Igual, _Cols.BitacoraId)
-            SQLBitacora.Where("A", "Emp_Id", TOperadorComparacion.Igual, _Cols.Emp_Id)
+            SQLBitacora.Where("A", "Bitacora_Id", OperadoresFiltros.Igual, _Cols.BitacoraId)
+            SQLBitacora.Where("A", "Emp_Id", OperadoresFiltros.Igual, _Cols.Emp_Id)
 
             If SQLBitacora.Open Then
                 If SQLBitacora.RowCount() > 0 Then

@@ -31,10 +31,10 @@ Partial Public Class TArticulo
                 Q.Selected(Suelto)
 
                 Q.From(New TFrom("Articulo", "A", True))
-                Q.Where(New TField("Emp_Id"), Operadores_Relac_Valores.Igual, New TValue([Param].Empresa))
+                Q.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue([Param].Empresa))
 
                 If [Param].Filtrar_Servicio_Externo Then
-                    Q.Where(New TField("Articulo_Servicio_Externo"), Operadores_Relac_Valores.Igual, New TValue(False))
+                    Q.Where(New TField("Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(False))
                 End If
 
                 If [Param].TipoFiltro = TParam.Codigo Then
@@ -43,14 +43,14 @@ Partial Public Class TArticulo
                     ' match on the typed text, so several articles can be returned.
                     Articulo_Equi = Determina_Equivalente([Param].Empresa, [Param].Articulo)
                     If Articulo_Equi <> [Param].Articulo Then
-                        Q.Where(New TField("A", "Articulo_ID"), Operadores_Relac_Valores.Igual, New TValue(Articulo_Equi))
+                        Q.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Articulo_Equi))
                     Else
-                        Q.Where(New TField("A", "Articulo_ID"), Operadores_Relac_Valores.Parecido, New TConjunto([Param].Articulo))
+                        Q.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto([Param].Articulo))
                     End If
                 ElseIf [Param].TipoFiltro = TParam.Nombre Then
                     ' Name and id are joined into one expression, so a single search text can
                     ' match either one. The supplier-return branch matches on the name only.
-                    Q.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), Operadores_Relac_Valores.Parecido, New TConjunto([Param].Nombre))
+                    Q.Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto([Param].Nombre))
                 End If
 
                 Q.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
@@ -64,38 +64,38 @@ Partial Public Class TArticulo
                 Q.From(New TFrom("Articulo", "A", True))
                 Q.From(New TFrom("Articulo_x_Proveedor", "B", True))
 
-                Q.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TValue([Param].Empresa))
+                Q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue([Param].Empresa))
                 ' Rows with an empty article id are excluded.
-                Q.Where(New TField("A", "Articulo_Id"), Operadores_Relac_Valores.Diferente, New TValue(""))
+                Q.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Diferente, New TValue(""))
 
                 ' Loose articles, those with a parent code, are left out of supplier returns
                 ' unless the caller asks for children.
                 If [Param].TipoElemento <> Incluir_Hijos Then
-                    Q.Where(New TField("Articulo_Codigo_Padre"), Operadores_Relac_Valores.Igual, New TValue(""))
+                    Q.Where(New TField("Articulo_Codigo_Padre"), OperadoresFiltros.Igual, New TValue(""))
                 End If
 
                 If [Param].Filtrar_Servicio_Externo Then
-                    Q.Where(New TField("Articulo_Servicio_Externo"), Operadores_Relac_Valores.Igual, New TValue(False))
+                    Q.Where(New TField("Articulo_Servicio_Externo"), OperadoresFiltros.Igual, New TValue(False))
                 End If
 
                 If [Param].TipoFiltro = TParam.Codigo Then
                     Articulo_Equi = Determina_Equivalente([Param].Empresa, [Param].Articulo)
 
                     If Articulo_Equi <> [Param].Articulo Then
-                        Q.Where(New TField("A", "Articulo_ID"), Operadores_Relac_Valores.Igual, New TValue(Articulo_Equi))
+                        Q.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Igual, New TValue(Articulo_Equi))
                     Else
-                        Q.Where(New TField("A", "Articulo_ID"), Operadores_Relac_Valores.Parecido, New TConjunto([Param].Articulo))
+                        Q.Where(New TField("A", "Articulo_ID"), OperadoresFiltros.Parecido, New TConjunto([Param].Articulo))
                     End If
 
                 ElseIf [Param].TipoFiltro = TParam.Nombre Then
-                    Q.Where(New TField("A", "Articulo_Nombre"), Operadores_Relac_Valores.Parecido, New TConjunto([Param].Nombre))
+                    Q.Where(New TField("A", "Articulo_Nombre"), OperadoresFiltros.Parecido, New TConjunto([Param].Nombre))
                 End If
 
                 ' B is tied to A by company and article in the WHERE clause. An article is listed
                 ' only if it is linked to this supplier.
-                Q.Where(New TField("B", "Prov_Id"), Operadores_Relac_Valores.Igual, New TValue([Param].Proveedor))
-                Q.Where(New TField("B", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("A", "Emp_Id"))
-                Q.Where(New TField("B", "Articulo_Id"), Operadores_Relac_Valores.Igual, New TField("A", "Articulo_Id"))
+                Q.Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TValue([Param].Proveedor))
+                Q.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                Q.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
                 Q.OrdenBy("A", "Articulo_Nombre", TipoOrden.Ascendente)
 
@@ -144,54 +144,54 @@ Partial Public Class TArticulo
             Dim Q As New TQuery(Me._Transaccion.Conexion)
 
             Dim _Dep As New TJoin(TTipoJoin.Left, "Departamento", "B", True)
-            _Dep.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("B", "Emp_Id"))
-            _Dep.Where(New TField("A", "Depto_Id"), Operadores_Relac_Valores.Igual, New TField("B", "Depto_Id"))
+            _Dep.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            _Dep.Where(New TField("A", "Depto_Id"), OperadoresFiltros.Igual, New TField("B", "Depto_Id"))
 
             Dim _Marca As New TJoin(TTipoJoin.Left, "Marca", "C", True)
-            _Marca.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("C", "Emp_Id"))
-            _Marca.Where(New TField("A", "Marca_Id"), Operadores_Relac_Valores.Igual, New TField("C", "Marca_Id"))
+            _Marca.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))
+            _Marca.Where(New TField("A", "Marca_Id"), OperadoresFiltros.Igual, New TField("C", "Marca_Id"))
 
             Dim _Casa As New TJoin(TTipoJoin.Left, "Casa", "D", True)
-            _Casa.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("D", "Emp_Id"))
-            _Casa.Where(New TField("A", "Casa_Id"), Operadores_Relac_Valores.Igual, New TField("D", "Casa_Id"))
+            _Casa.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("D", "Emp_Id"))
+            _Casa.Where(New TField("A", "Casa_Id"), OperadoresFiltros.Igual, New TField("D", "Casa_Id"))
 
             Dim _Tipo As New TJoin(TTipoJoin.Left, "Tipo_Articulo", "E", True)
-            _Tipo.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("E", "Emp_Id"))
-            _Tipo.Where(New TField("A", "Tipo_Articulo_Id"), Operadores_Relac_Valores.Igual, New TField("E", "Tipo_Articulo_Id"))
+            _Tipo.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            _Tipo.Where(New TField("A", "Tipo_Articulo_Id"), OperadoresFiltros.Igual, New TField("E", "Tipo_Articulo_Id"))
 
             ' Level 4 is matched from the article's full category key. Each level above it joins
             ' from the level just below, using one fewer key column. This walks up the category
             ' tree.
             Dim _SubCategoria4 As New TJoin(TTipoJoin.Left, "SubCategoria4_Articulo", "F", True)
-            _SubCategoria4.Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("F", "Emp_Id"))
-            _SubCategoria4.Where(New TField("A", "Categoria_Id"), Operadores_Relac_Valores.Igual, New TField("F", "Categoria_Id"))
-            _SubCategoria4.Where(New TField("A", "SubCategoria_Id"), Operadores_Relac_Valores.Igual, New TField("F", "SubCategoria_Id"))
-            _SubCategoria4.Where(New TField("A", "SubCategoria2_Id"), Operadores_Relac_Valores.Igual, New TField("F", "SubCategoria2_Id"))
-            _SubCategoria4.Where(New TField("A", "SubCategoria3_Id"), Operadores_Relac_Valores.Igual, New TField("F", "SubCategoria3_Id"))
-            _SubCategoria4.Where(New TField("A", "SubCategoria4_Id"), Operadores_Relac_Valores.Igual, New TField("F", "SubCategoria4_Id"))
+            _SubCategoria4.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("F", "Emp_Id"))
+            _SubCategoria4.Where(New TField("A", "Categoria_Id"), OperadoresFiltros.Igual, New TField("F", "Categoria_Id"))
+            _SubCategoria4.Where(New TField("A", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("F", "SubCategoria_Id"))
+            _SubCategoria4.Where(New TField("A", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("F", "SubCategoria2_Id"))
+            _SubCategoria4.Where(New TField("A", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("F", "SubCategoria3_Id"))
+            _SubCategoria4.Where(New TField("A", "SubCategoria4_Id"), OperadoresFiltros.Igual, New TField("F", "SubCategoria4_Id"))
 
             Dim _SubCategoria3 As New TJoin(TTipoJoin.Left, "SubCategoria3_Articulo", "G", True)
             ' This join uses alias F, not A, so it depends on the level-4 row found above.
-            _SubCategoria3.Where(New TField("F", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("G", "Emp_Id"))
-            _SubCategoria3.Where(New TField("F", "Categoria_Id"), Operadores_Relac_Valores.Igual, New TField("G", "Categoria_Id"))
-            _SubCategoria3.Where(New TField("F", "SubCategoria_Id"), Operadores_Relac_Valores.Igual, New TField("G", "SubCategoria_Id"))
-            _SubCategoria3.Where(New TField("F", "SubCategoria2_Id"), Operadores_Relac_Valores.Igual, New TField("G", "SubCategoria2_Id"))
-            _SubCategoria3.Where(New TField("F", "SubCategoria3_Id"), Operadores_Relac_Valores.Igual, New TField("G", "SubCategoria3_Id"))
+            _SubCategoria3.Where(New TField("F", "Emp_Id"), OperadoresFiltros.Igual, New TField("G", "Emp_Id"))
+            _SubCategoria3.Where(New TField("F", "Categoria_Id"), OperadoresFiltros.Igual, New TField("G", "Categoria_Id"))
+            _SubCategoria3.Where(New TField("F", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("G", "SubCategoria_Id"))
+            _SubCategoria3.Where(New TField("F", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("G", "SubCategoria2_Id"))
+            _SubCategoria3.Where(New TField("F", "SubCategoria3_Id"), OperadoresFiltros.Igual, New TField("G", "SubCategoria3_Id"))
 
             Dim _SubCategoria2 As New TJoin(TTipoJoin.Left, "SubCategoria2_Articulo", "H", True)
-            _SubCategoria2.Where(New TField("G", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("H", "Emp_Id"))
-            _SubCategoria2.Where(New TField("G", "Categoria_Id"), Operadores_Relac_Valores.Igual, New TField("H", "Categoria_Id"))
-            _SubCategoria2.Where(New TField("G", "SubCategoria_Id"), Operadores_Relac_Valores.Igual, New TField("H", "SubCategoria_Id"))
-            _SubCategoria2.Where(New TField("G", "SubCategoria2_Id"), Operadores_Relac_Valores.Igual, New TField("H", "SubCategoria2_Id"))
+            _SubCategoria2.Where(New TField("G", "Emp_Id"), OperadoresFiltros.Igual, New TField("H", "Emp_Id"))
+            _SubCategoria2.Where(New TField("G", "Categoria_Id"), OperadoresFiltros.Igual, New TField("H", "Categoria_Id"))
+            _SubCategoria2.Where(New TField("G", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("H", "SubCategoria_Id"))
+            _SubCategoria2.Where(New TField("G", "SubCategoria2_Id"), OperadoresFiltros.Igual, New TField("H", "SubCategoria2_Id"))
 
             Dim _SubCategoria As New TJoin(TTipoJoin.Left, "SubCategoria_Articulo", "I", True)
-            _SubCategoria.Where(New TField("H", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("I", "Emp_Id"))
-            _SubCategoria.Where(New TField("H", "Categoria_Id"), Operadores_Relac_Valores.Igual, New TField("I", "Categoria_Id"))
-            _SubCategoria.Where(New TField("H", "SubCategoria_Id"), Operadores_Relac_Valores.Igual, New TField("I", "SubCategoria_Id"))
+            _SubCategoria.Where(New TField("H", "Emp_Id"), OperadoresFiltros.Igual, New TField("I", "Emp_Id"))
+            _SubCategoria.Where(New TField("H", "Categoria_Id"), OperadoresFiltros.Igual, New TField("I", "Categoria_Id"))
+            _SubCategoria.Where(New TField("H", "SubCategoria_Id"), OperadoresFiltros.Igual, New TField("I", "SubCategoria_Id"))
 
             Dim _Categoria As New TJoin(TTipoJoin.Left, "Categoria_Articulo", "J", True)
-            _Categoria.Where(New TField("I", "Emp_Id"), Operadores_Relac_Valores.Igual, New TField("J", "Emp_Id"))
-            _Categoria.Where(New TField("I", "Categoria_Id"), Operadores_Relac_Valores.Igual, New TField("J", "Categoria_Id"))
+            _Categoria.Where(New TField("I", "Emp_Id"), OperadoresFiltros.Igual, New TField("J", "Emp_Id"))
+            _Categoria.Where(New TField("I", "Categoria_Id"), OperadoresFiltros.Igual, New TField("J", "Categoria_Id"))
 
             With Q
                 .Selected(New TField("A", "Articulo_Id", "Id"))
@@ -211,14 +211,14 @@ Partial Public Class TArticulo
                 .From(_SubCategoria)
                 .From(_Categoria)
 
-                .Where(New TField("A", "Emp_Id"), Operadores_Relac_Valores.Igual, New TValue([Param].Empresa))
-                .Where(New TField("A", "Depto_Id"), Operadores_Relac_Valores.En, New TConjunto([Param].Departamentos))
-                .Where(New TField("A", "Casa_Id"), Operadores_Relac_Valores.En, New TConjunto([Param].Casas))
-                .Where(New TField("A", "Marca_Id"), Operadores_Relac_Valores.En, New TConjunto([Param].Marcas))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue([Param].Empresa))
+                .Where(New TField("A", "Depto_Id"), OperadoresFiltros.En, New TConjunto([Param].Departamentos))
+                .Where(New TField("A", "Casa_Id"), OperadoresFiltros.En, New TConjunto([Param].Casas))
+                .Where(New TField("A", "Marca_Id"), OperadoresFiltros.En, New TConjunto([Param].Marcas))
                 ' Consecutivo is read from the level-4 row, so this filters by the leaf category.
-                .Where(New TField("F", "Consecutivo"), Operadores_Relac_Valores.En, New TConjunto([Param].Consecutivos))
-                .Where(New TField("A", "Tipo_Articulo_id"), Operadores_Relac_Valores.En, New TConjunto([Param].TipoArticulos))
-                .Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), Operadores_Relac_Valores.Parecido, New TConjunto([Param].Nombre))
+                .Where(New TField("F", "Consecutivo"), OperadoresFiltros.En, New TConjunto([Param].Consecutivos))
+                .Where(New TField("A", "Tipo_Articulo_id"), OperadoresFiltros.En, New TConjunto([Param].TipoArticulos))
+                .Where(New TField("A", "Articulo_Nombre + A.Articulo_Id"), OperadoresFiltros.Parecido, New TConjunto([Param].Nombre))
             End With
 
             If Q.Open Then

@@ -68,8 +68,8 @@ Public Class TComision
             Upd.SetValue("Comision_Fec_Actualizacion", New TValue(Now()))
             ' The row is matched on both Emp_Id and Comision_Id, so neither key can be changed
             ' through Modify.
-            Upd.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-            Upd.Where(New TField("Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
+            Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Upd.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
             If Upd.Execute Then Return True Else _MsgError = Upd.MSG_Error
             Return False
 
@@ -89,21 +89,21 @@ Public Class TComision
 
             '//Elimina Sucursales 
             Del.Table = "COMI_Comision_X_Sucursal"
-            Del.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-            Del.Where(New TField("Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
+            Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Del.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
             If Del.Execute Then
                 Del.Clear()
                 '//Elimina Vendedores 
                 Del.Table = "COMI_Comision_X_Vendedor"
-                Del.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-                Del.Where(New TField("Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
+                Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                Del.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
                 If Del.Execute Then
                     Del.Clear()
 
                     '//Elimina Comisiones
                     Del.Table = "COMI_Comision"
-                    Del.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-                    Del.Where(New TField("Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
+                    Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                    Del.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
                     If Not Del.Execute Then
                         Throw New Exception(Del.MSG_Error)
                     End If
@@ -137,8 +137,8 @@ Public Class TComision
             Query.Selected(New TField("A", "Comision_Calculo"))
 
             Query.From(New TFrom("COMI_Comision", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
             ' Only a found row loads Col through Record_Load. Not found resets Col and sets Eof. A
             ' query error returns False without changing Eof, so check MsgError to tell the two
             ' apart.
@@ -171,12 +171,12 @@ Public Class TComision
             Query.Selected(New TField("A", "Comision_Id", "Id"))
             Query.Selected(New TField("A", "Comision_Nombre", "Nombre"))
             Query.From(New TFrom("COMI_Comision", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), Opera.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Any filter type other than Id or Nombre lists every plan of the company.
             If Param.TipoFiltro = TParam.Id Then
-                Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(Param.Id))
+                Query.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Comision_Nombre"), Opera.Parecido, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Success with zero rows still returns True, and Eof reports the empty result. Col is
@@ -206,11 +206,11 @@ Public Class TComision
             Query.Selected(New TField("A", "Comision_Id", "Id"))
             Query.Selected(New TField("A", "Comision_Nombre", "Nombre"))
             Query.From(New TFrom("COMI_Comision", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), Opera.Igual, New TValue(Param.Empresa))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Id Then
-                Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(Param.Id))
+                Query.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Nombre Then
-                Query.Where(New TField("A", "Comision_Nombre"), Opera.Parecido, New TConjunto(Param.Nombre))
+                Query.Where(New TField("A", "Comision_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
 
             ' Only Id and Nombre are filled in the returned records. An empty match gives an empty
@@ -263,8 +263,8 @@ Public Class TComision
             Dim Del As New WELVAVEX.AccesoDatos.TDelete(Me._Transaccion.Conexion)
             'Borra sucursales
             Del.Table = "COMI_Comision_x_Sucursal"
-            Del.Where(New TField("Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-            Del.Where(New TField("Comision_Id"), Opera.Igual, New TValue(pComision_Id))
+            Del.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Del.Where(New TField("Comision_Id"), OperadoresFiltros.Igual, New TValue(pComision_Id))
             If Not Del.Execute() Then
                 Throw New Exception(Del.MSG_Error)
             End If
@@ -305,10 +305,10 @@ Public Class TComision
             Dim Query As New TQuery(Me._Transaccion.Conexion)
             Query.Selected(New TField("A", "Comision_Id"))
             Query.From(New TFrom("COMI_Comision_Pago", "A", True))
-            Query.Where(New TField("A", "Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
-            Query.Where(New TField("A", "Comision_Id"), Opera.Igual, New TValue(_Cols.Comision_Id))
-            Query.Where(New TField("A", "ComPago_Ano"), Opera.Igual, New TValue(pAnno))
-            Query.Where(New TField("A", "ComPago_Mes"), Opera.Igual, New TValue(pMes))
+            Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Query.Where(New TField("A", "Comision_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Comision_Id))
+            Query.Where(New TField("A", "ComPago_Ano"), OperadoresFiltros.Igual, New TValue(pAnno))
+            Query.Where(New TField("A", "ComPago_Mes"), OperadoresFiltros.Igual, New TValue(pMes))
             ' True means a payment row exists for this plan, year and month. Nothing is loaded
             ' into Col here. A query error also returns False, with the reason in MsgError.
             If Query.Open Then
@@ -358,7 +358,7 @@ Public Class TComision
         Dim Query As New TQuery(Me._Transaccion.Conexion)
         Query.Selected(New TMax(New TField("A", "Comision_Id"), "Maximo"))
         Query.From(New TFrom("COMI_Comision", "A", True))
-        Query.Where(New TField("A", "Emp_Id"), Opera.Igual, New TValue(_Cols.Emp_Id))
+        Query.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If Query.Open Then
             If IsDBNull(Query.Data.Rows(0).Item("Maximo")) Then
                 Return 1

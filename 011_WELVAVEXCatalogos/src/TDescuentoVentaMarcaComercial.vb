@@ -52,9 +52,9 @@ Public Class TDescuentoVentaMarcaComercial
             Dim _Q As New TDelete(_Transaccion.Conexion)
             With _Q
                 .Table = "Descuento_Venta_Marca_Comercial"
-                .Where(New TField("Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("Marca_Comercial_Id"), Opcode.Igual, New TValue(_Cols.Marca_Comercial_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("Marca_Comercial_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Marca_Comercial_Id))
                 If Not .Execute Then Throw New Exception(.MSG_Error)
 
                 ' The audit row is written only when the delete hit a row, so removing a link that
@@ -84,9 +84,9 @@ Public Class TDescuentoVentaMarcaComercial
                 .Selected(New TField("A", "Marca_Comercial_Id"))
                 .Selected(New TField("A", "Consecutivo"))
                 .From(New TFrom("Descuento_Venta_Marca_Comercial", "A"))
-                .Where(New TField("A", "Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("A", "Marca_Comercial_Id"), Opcode.Igual, New TValue(_Cols.Marca_Comercial_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("A", "Marca_Comercial_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Marca_Comercial_Id))
 
                 If Not .Open Then Throw New Exception(.MSG_Error)
                 If .RowCount > 0 Then
@@ -123,8 +123,8 @@ Public Class TDescuentoVentaMarcaComercial
                 .Selected(New TField("A", "Marca_Comercial_Id"))
                 .From(New TFrom("Descuento_Venta_Marca_Comercial", "A"))
                 ' This filters by Param, not by Col, so the caller's Col is left untouched.
-                .Where(New TField("A", "Emp_Id"), Opcode.Igual, New TValue(Param.Empresa))
-                .Where(New TField("A", "Descuento_Id"), Opcode.Igual, New TValue(Param.Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
 
                 If .Open Then
                     If .RowCount > 0 Then

@@ -55,9 +55,9 @@ Public Class TDescuentoVentaProveedor
             With _Q
                 .Table = "Descuento_Venta_Proveedor"
                 ' This matches the row by the same three-column key as ListKey and Remove.
-                .Where(New TField("Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("Prov_Id"), Opcode.Igual, New TValue(_Cols.Proveedor_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_Id))
                 If .Execute Then
                     Return True
                 Else
@@ -82,9 +82,9 @@ Public Class TDescuentoVentaProveedor
             Dim _Q As New TDelete(_Transaccion.Conexion)
             With _Q
                 .Table = "Descuento_Venta_Proveedor"
-                .Where(New TField("Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("Prov_Id"), Opcode.Igual, New TValue(_Cols.Proveedor_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_Id))
                 If .Execute Then
                     Return True
                 Else
@@ -108,9 +108,9 @@ Public Class TDescuentoVentaProveedor
                 .Selected(New TField("A", "Descuento_Id"))
                 .Selected(New TField("A", "Prov_Id"))
                 .From(New TFrom("Descuento_Venta_Proveedor", "A"))
-                .Where(New TField("A", "Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("A", "Prov_Id"), Opcode.Igual, New TValue(_Cols.Proveedor_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_Id))
                 ' A failed query logs and returns False. An empty result returns False without
                 ' logging, and sets _Eof and "No hay datos" so callers can tell the two apart.
                 If .Open Then
@@ -149,9 +149,9 @@ Public Class TDescuentoVentaProveedor
                 .Selected(New TField("A", "Descuento_Id"))
                 .Selected(New TField("A", "Prov_Id"))
                 .From(New TFrom("Descuento_Venta_Proveedor", "A"))
-                .Where(New TField("A", "Emp_ID"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Descuento_ID"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
-                .Where(New TField("A", "Prov_Id"), Opcode.Igual, New TValue(_Cols.Proveedor_Id))
+                .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Descuento_ID"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Proveedor_Id))
                 
                 If Not .Open Then
                     Save_Msg(Me, _Q.MSG_Error, "List")
@@ -187,8 +187,8 @@ Public Class TDescuentoVentaProveedor
                 .From(New TFrom("Descuento_Venta_Proveedor", "A"))
                 ' The filter values come from Col's Emp_Id and Descuento_Id, so Col must be set
                 ' before calling.
-                .Where(New TField("A", "Emp_Id"), Opcode.Igual, New TValue(_Cols.Emp_Id))
-                .Where(New TField("A", "Descuento_Id"), Opcode.Igual, New TValue(_Cols.Descuento_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                .Where(New TField("A", "Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))
 
                 If .Open Then
                     If .RowCount > 0 Then

@@ -167,7 +167,7 @@ Public Class TImpuesto
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
                 ' This matches names that start with Param.Nombre, not names that merely
                 ' contain it.
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -202,7 +202,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -257,7 +257,7 @@ Public Class TImpuesto
             Sql.From(Jo2)
             Sql.Where(New TField("A", "Emp_Id"), , Param.Empresa)
             ' Tax id 0 never appears in these lists.
-            Sql.Where(New TField("A", "Impuesto_Id"), TOperadorFiltro.Diferente, New TValue(0))
+            Sql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             ' Taxes that the client's type is already exempt from are left out of the
             ' per-client list. That exemption is handled at type level through
@@ -271,7 +271,7 @@ Public Class TImpuesto
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.AndExits(Sql1)
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
@@ -320,12 +320,12 @@ Public Class TImpuesto
             Sql.From(New TFrom("Impuesto", "A", True))
             Sql.From(Jo)
             Sql.Where(New TField("A", "Emp_Id"), , Param.Empresa)
-            Sql.Where(New TField("A", "Impuesto_Id"), TOperadorFiltro.Diferente, New TValue(0))
+            Sql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -365,11 +365,11 @@ Public Class TImpuesto
             Sql.From(New TFrom("Impuesto", "A", True))
             Sql.From(Jo1)
             Sql.Where(New TField("A", "Emp_Id"), , Param.Empresa)
-            Sql.Where(New TField("A", "Impuesto_Id"), TOperadorFiltro.Diferente, New TValue(0))
+            Sql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then
@@ -412,12 +412,12 @@ Public Class TImpuesto
             Sql.From(New TFrom("Impuesto", "A", True))
             Sql.From(Jo)
             Sql.Where(New TField("A", "Emp_Id"), , Param.Empresa)
-            Sql.Where(New TField("A", "Impuesto_Id"), TOperadorFiltro.Diferente, New TValue(0))
+            Sql.Where(New TField("A", "Impuesto_Id"), OperadoresFiltros.Diferente, New TValue(0))
 
             If Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Id Then
                 Sql.Where(New TField("A", "Impuesto_Id"), , Param.Id)
             ElseIf Param.TipoFiltro = WELVAVEX.AccesoTablas.TParam.Nombre Then
-                Sql.Where(New TField("A", "Impuesto_Nombre"), TOperadorFiltro.Parecido, New TConjunto(Param.Nombre))
+                Sql.Where(New TField("A", "Impuesto_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             End If
             Sql.OrdenBy(New TField("A", "Impuesto_Nombre"))
             If Sql.Open Then

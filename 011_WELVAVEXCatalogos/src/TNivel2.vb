@@ -67,9 +67,9 @@ Public Class TNivel2
             obj.Table = "Nivel2"
             obj.SetValue("Nivel2_Nombre", New TValue(_Cols.Nombre))
             obj.SetValue("Nivel2_Fec_Actualizacion", New TValue(Now))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(_Cols.Emp_id))
-            obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(_Cols.Nivel1_id))
-            obj.Where(New TField("Nivel2_id"), Operador.Igual, New TValue(_Cols.Nivel2_id))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            obj.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
             If obj.Execute Then
                 Return True
             Else
@@ -89,9 +89,9 @@ Public Class TNivel2
 
             Dim obj As New TDelete(Me._Transaccion.Conexion)
             obj.Table = "Nivel2"
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(_Cols.Emp_id))
-            obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(_Cols.Nivel1_id))
-            obj.Where(New TField("Nivel2_id"), Operador.Igual, New TValue(_Cols.Nivel2_id))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            obj.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
             If obj.Execute Then
                 Return True
             Else
@@ -119,9 +119,9 @@ Public Class TNivel2
             obj.Selected(New TField("A", "Nivel2_id"))
             obj.Selected(New TField("A", "Nivel2_Nombre"))
             obj.From(New TFrom("Nivel2", "A", True))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(_Cols.Emp_id))
-            obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(_Cols.Nivel1_id))
-            obj.Where(New TField("Nivel2_id"), Operador.Igual, New TValue(_Cols.Nivel2_id))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+            obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
+            obj.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_id))
             If obj.Open Then
                 If obj.RowCount > 0 Then
                     _Eof = False
@@ -169,14 +169,14 @@ Public Class TNivel2
             ' The column alias is the configured level name, so a grid shows it as the header.
             obj.Selected(New TField("A", "Nivel2_Nombre", Titulo))
             obj.From(New TFrom("Nivel2", "A", True))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(Param.Empresa))
-            obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(Param.Nivel1))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
             ' Only the Nombre and Id filter types add a condition; any other TipoFiltro lists
             ' every row of the company and first-level category.
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
+                obj.Where(New TField("A", "Nivel2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
 
 
@@ -221,14 +221,14 @@ Public Class TNivel2
             obj.Selected(New TField("A", "Nivel2_id", "Id"))
             obj.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             obj.From(New TFrom("Nivel2", "A", True))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(Param.Empresa))
-            obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(Param.Nivel1))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
 
 
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
+                obj.Where(New TField("A", "Nivel2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             obj.OrdenBy(New TField("A", "Nivel2_Nombre"), TipoOrden.Ascendente)
             If obj.Open Then
@@ -268,11 +268,11 @@ Public Class TNivel2
             obj.Selected(New TField("A", "Nivel2_id", "Nivel2_Id"))
             obj.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             obj.From(New TFrom("Nivel2", "A", True))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(Param.Empresa))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                obj.Where(New TField("A", "Nivel2_Nombre"), Operador.Parecido, New TConjunto(Param.Nombre))
+                obj.Where(New TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                obj.Where(New TField("A", "Nivel2_Id"), Operador.Igual, New TValue(Param.Id))
+                obj.Where(New TField("A", "Nivel2_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             obj.OrdenBy(New TField("A", "Nivel2_Nombre"), TipoOrden.Ascendente)
             If obj.Open Then
@@ -315,8 +315,8 @@ Public Class TNivel2
         Dim obj As New TQuery(Me._Transaccion.Conexion)
         obj.Selected(New TMax(New TField("A", "Nivel2_id"), "Maximo"))
         obj.From(New TFrom("Nivel2", "A", True))
-        obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(_Cols.Emp_id))
-        obj.Where(New TField("Nivel1_id"), Operador.Igual, New TValue(_Cols.Nivel1_id))
+        obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
+        obj.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_id))
         If obj.Open Then
             ' MAX over no matching rows still returns one row, with a NULL value, so this check is
             ' what yields 1 for an empty group.
@@ -361,7 +361,7 @@ Public Class TNivel2
             obj.Selected(New TField("A", "Nivel2_id", "Id"))
             obj.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             obj.From(New TFrom("Nivel2", "A", True))
-            obj.Where(New TField("Emp_id"), Operador.Igual, New TValue(pEmp_Id))
+            obj.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
 
             If obj.Open Then
                 If obj.RowCount > 0 Then

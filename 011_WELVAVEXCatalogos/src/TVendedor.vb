@@ -114,8 +114,8 @@ Public Class TVendedor
             Tabla.SetValue("Vendedor_Fec_Actualizacion", New TValue(Now))
             Tabla.SetValue("Cadena_Id", New TValue(_Cols.Cadena_Id))
             Tabla.SetValue("Codigo_Interfaz", New TValue(_Cols.Codigo_Interfaz))
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
 
             If Tabla.Execute Then
                 Return True
@@ -140,8 +140,8 @@ Public Class TVendedor
             _Bitacora.Concepto = Me.GetType.Name
             Dim Tabla As New TDelete(_Transaccion.Conexion)
             Tabla.Table = "Vendedor"
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
             If Tabla.Execute Then
                 ' The log entry is built only after the delete succeeded, so a failed delete
                 ' leaves no entry.
@@ -193,8 +193,8 @@ Public Class TVendedor
             Tabla.Selected(New TField("A", "Cadena_Id"))
             Tabla.Selected(New TField("A", "Codigo_Interfaz"))
             Tabla.From(New TFrom("Vendedor", "A", True))
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
             If Tabla.Open Then
                 If Tabla.RowCount > 0 Then
                     _Eof = False
@@ -242,9 +242,9 @@ Public Class TVendedor
             Tabla.Selected(New TField("A", "Cadena_Id"))
             Tabla.Selected(New TField("A", "Codigo_Interfaz"))
             Tabla.From(New TFrom("Vendedor", "A", True))
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("Cadena_Id"), Comparador.Igual, New TValue(_Cols.Cadena_Id))
-            Tabla.Where(New TField("Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cadena_Id))
+            Tabla.Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
             If Tabla.Open Then
                 If Tabla.RowCount > 0 Then
                     _Eof = False
@@ -286,9 +286,9 @@ Public Class TVendedor
             Tabla.Selected(New TField("A", "Cadena_Id"))
             Tabla.Selected(New TField("A", "Codigo_Interfaz"))
             Tabla.From(New TFrom("Vendedor", "A", True))
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
-            Tabla.Where(New TField("Vendedor_Activo"), Comparador.Igual, New TValue(True))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(True))
             If Tabla.Open Then
                 If Tabla.RowCount > 0 Then
                     _Eof = False
@@ -338,12 +338,12 @@ Public Class TVendedor
             ' Listing two tables with no join object makes this an inner join. A salesperson
             ' without a row for this branch is not returned.
             Tabla.From(New TFrom("Vendedor_x_Sucursal", "VS", True))
-            Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
-            Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(_Cols.Vendedor_Id))
-            Tabla.Where(New TField("VS", "Suc_Id"), Comparador.Igual, New TValue(pSuc_Id))
-            Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TField("VS", "Emp_Id"))
-            Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TField("VS", "Vendedor_Id"))
-            Tabla.Where(New TField("A", "Vendedor_Activo"), Comparador.Igual, New TValue(1))
+            Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Tabla.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Vendedor_Id))
+            Tabla.Where(New TField("VS", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("VS", "Emp_Id"))
+            Tabla.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("VS", "Vendedor_Id"))
+            Tabla.Where(New TField("A", "Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(1))
 
             If Tabla.Open Then
                 If Tabla.RowCount > 0 Then
@@ -378,24 +378,24 @@ Public Class TVendedor
             ' This is a left join, so a salesperson whose chain is missing still appears, with
             ' "Sin Definir" as the chain name.
             Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
-            FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
-            FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
+            FromCadena.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            FromCadena.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
             Tabla.Selected(New TField("A", "Vendedor_Id", "Id"))
             Tabla.Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
             Tabla.Selected(New TIsNull(New TField("B", "Cadena_Nombre"), New TValue("Sin Definir"), "Cadena"))
             Tabla.From(New TFrom("Vendedor", "A", True))
             Tabla.From(FromCadena)
-            Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             ' Nombre filters by name. Cadena filters by chain and name together. Id matches
             ' exactly. Any other filter type lists every salesperson of the company.
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
-                Tabla.Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
+                Tabla.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Tabla.OrdenBy(New TField("A", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
             If Tabla.Open Then
@@ -427,8 +427,8 @@ Public Class TVendedor
         Try
             Dim ListaNew As New List(Of TRegVendedor)
             Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
-            FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
-            FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
+            FromCadena.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            FromCadena.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
             Tabla.Selected(New TField("A", "Vendedor_Id", "Id"))
             Tabla.Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
@@ -436,14 +436,14 @@ Public Class TVendedor
             Tabla.Selected(New TField("A", "Codigo_Interfaz", "Codigo_Interfaz"))
             Tabla.From(New TFrom("Vendedor", "A", True))
             Tabla.From(FromCadena)
-            Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Cadena Then
-                Tabla.Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
+                Tabla.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Tabla.OrdenBy(New TField("A", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
             If Tabla.Open Then
@@ -472,8 +472,8 @@ Public Class TVendedor
     Public Function Lista_x_Cadenas(ByVal Param As ParamFilter) As Boolean
         Try
             Dim FromCadena As New TJoin(TTipoJoin.Left, "Cadena", "B", True)
-            FromCadena.Where(New TField("B", "Emp_Id"), Comparador.Igual, New TField("A", "Emp_Id"))
-            FromCadena.Where(New TField("B", "Cadena_Id"), Comparador.Igual, New TField("A", "Cadena_Id"))
+            FromCadena.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            FromCadena.Where(New TField("B", "Cadena_Id"), OperadoresFiltros.Igual, New TField("A", "Cadena_Id"))
             Dim Tabla As New TQuery(_Transaccion.Conexion)
             Tabla.Selected(New TField("A", "Vendedor_Id", "Id"))
             Tabla.Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
@@ -481,8 +481,8 @@ Public Class TVendedor
             Tabla.Selected(New TField("B", "Cadena_Nombre", "Cadena_Nombre"))
             Tabla.From(New TFrom("Vendedor", "A", True))
             Tabla.From(FromCadena)
-            Tabla.Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-            Tabla.Where(New TField("A", "Cadena_ID"), Comparador.En, New TConjunto(Param.Cadenas))
+            Tabla.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("A", "Cadena_ID"), OperadoresFiltros.En, New TConjunto(Param.Cadenas))
             Tabla.OrdenBy("B", "Cadena_Nombre", TipoOrden.Ascendente)
             Tabla.OrdenBy("A", "Vendedor_Nombre_Completo", TipoOrden.Ascendente)
           
@@ -515,19 +515,19 @@ Public Class TVendedor
             Tabla.Selected(New TField("A", "Vendedor_Id", "Id"))
             Tabla.Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
             Tabla.From(New TFrom("Vendedor", "A", True))
-            Tabla.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-            Tabla.Where(New TField("Vendedor_Activo"), Comparador.Igual, New TValue(True))
+            Tabla.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(True))
             ' Param.Cadena is compared with Nothing, which is zero for a number, so chain 0 means
             ' no chain filter.
             If Param.Cadena <> Nothing Then
-                Tabla.Where(New TField("Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
+                Tabla.Where(New TField("Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             End If
             ' Only Nombre and Id are handled here. A Cadena filter type narrows the list only
             ' through Param.Cadena above.
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Tabla.Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
+                Tabla.Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             End If
             Tabla.OrdenBy(New TField("A", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
 
@@ -561,18 +561,18 @@ Public Class TVendedor
                 .Selected(New TField("A", "Vendedor_Nombre_Completo", "Nombre"))
                 .From(New TFrom("Vendedor", "A", True))
                 .From(New TFrom("Cadena", "B", True))
-                .Where(New TField("A", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-                .Where(New TField("A", "Vendedor_Activo"), Comparador.Igual, New TValue(True))
-                .Where(New TField("A", "Emp_Id"), Comparador.Igual, New TField("B", "Emp_Id"))
-                .Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TField("B", "Cadena_Id"))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+                .Where(New TField("A", "Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(True))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+                .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TField("B", "Cadena_Id"))
                 ' As in ListaActivos, chain 0 means no chain filter.
                 If Param.Cadena <> Nothing Then
-                    .Where(New TField("A", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
+                    .Where(New TField("A", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
                 End If
                 If Param.TipoFiltro = TParam.Nombre Then
-                    .Where(New TField("A", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                    .Where(New TField("A", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
                 ElseIf Param.TipoFiltro = TParam.Id Then
-                    .Where(New TField("A", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
+                    .Where(New TField("A", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
                 End If
                 .OrdenBy(New TField("A", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
             End With
@@ -605,17 +605,17 @@ Public Class TVendedor
             Tabla.Selected(New TField("V", "Vendedor_Nombre_Completo", "Nombre"))
             Tabla.From(New TFrom("Vendedor", "V", True))
             Tabla.From(New TFrom("Vendedor_x_Sucursal", "VS", True))
-            Tabla.Where(New TField("V", "Vendedor_Activo"), Comparador.Igual, New TValue(True))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-            Tabla.Where(New TField("Vs", "Suc_Id"), Comparador.Igual, New TValue(Param.Sucursal))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TField("VS", "Emp_Id"))
-            Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TField("VS", "Vendedor_Id"))
+            Tabla.Where(New TField("V", "Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(True))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("Vs", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TField("VS", "Emp_Id"))
+            Tabla.Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("VS", "Vendedor_Id"))
             If Param.TipoFiltro = TParam.Nombre Then
-                Tabla.Where(New TField("V", "Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+                Tabla.Where(New TField("V", "Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Id Then
-                Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TValue(Param.Id))
+                Tabla.Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.Igual, New TValue(Param.Id))
             ElseIf Param.TipoFiltro = TParam.Cadenas Then
-                Tabla.Where(New TField("V", "Cadena_Id"), Comparador.Igual, New TValue(Param.Cadena))
+                Tabla.Where(New TField("V", "Cadena_Id"), OperadoresFiltros.Igual, New TValue(Param.Cadena))
             End If
             Tabla.OrdenBy(New TField("V", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
 
@@ -650,10 +650,10 @@ Public Class TVendedor
             Tabla.Selected(New TField("V", "Vendedor_Nombre_Completo", "Nombre"))
             Tabla.From(New TFrom("Vendedor", "V", True))
             Tabla.From(New TFrom("Vendedor_x_Sucursal", "VS", True))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TValue(pEmp_Id))
-            Tabla.Where(New TField("Vs", "Suc_Id"), Comparador.Igual, New TValue(pSuc_Id))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TField("VS", "Emp_Id"))
-            Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TField("VS", "Vendedor_Id"))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            Tabla.Where(New TField("Vs", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TField("VS", "Emp_Id"))
+            Tabla.Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("VS", "Vendedor_Id"))
             If Tabla.Open Then
                 Lista = (From P In Tabla.Data.Rows
                             Select New TRegVendedor With {.Vendedor_Id = P("ID"),
@@ -682,17 +682,17 @@ Public Class TVendedor
             Tabla.Selected(New TField("V", "Vendedor_Nombre_Completo", "Nombre"))
             Tabla.From(New TFrom("Vendedor", "V", True))
             Tabla.From(New TFrom("Vendedor_x_Sucursal", "VS", True))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TValue(Param.Empresa))
-            Tabla.Where(New TField("Vs", "Suc_Id"), Comparador.Igual, New TValue(Param.Sucursal))
-            Tabla.Where(New TField("V", "Emp_Id"), Comparador.Igual, New TField("VS", "Emp_Id"))
-            Tabla.Where(New TField("V", "Vendedor_Id"), Comparador.Igual, New TField("VS", "Vendedor_Id"))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            Tabla.Where(New TField("Vs", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Param.Sucursal))
+            Tabla.Where(New TField("V", "Emp_Id"), OperadoresFiltros.Igual, New TField("VS", "Emp_Id"))
+            Tabla.Where(New TField("V", "Vendedor_Id"), OperadoresFiltros.Igual, New TField("VS", "Vendedor_Id"))
             ' The id, converted to varchar, is joined to the full name, so one search text can
             ' match either part. For example, id 30000025 with name ANA is searched as
             ' "30000025ANA". The expression is passed as raw T-SQL, in place of a field name.
-            Tabla.Where(New TField("convert(varchar,V.Vendedor_Id) + V.Vendedor_Nombre_Completo"), Comparador.Parecido, New TConjunto(Param.Nombre))
+            Tabla.Where(New TField("convert(varchar,V.Vendedor_Id) + V.Vendedor_Nombre_Completo"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
 
             If Param.TipoFiltro = TParam.Activo Then
-                Tabla.Where(New TField("V", "Vendedor_Activo"), Comparador.Igual, New TValue(Param.Activo))
+                Tabla.Where(New TField("V", "Vendedor_Activo"), OperadoresFiltros.Igual, New TValue(Param.Activo))
             End If
             Tabla.OrdenBy(New TField("V", "Vendedor_Nombre_Completo"), TipoOrden.Ascendente)
             If Tabla.Open Then
@@ -743,7 +743,7 @@ Public Class TVendedor
         Dim sql As New TQuery(_Transaccion.Conexion)
         sql.Selected(New TMax(New TField("A", "Vendedor_ID"), "Maximo"))
         sql.From(New TFrom("Vendedor", "A", True))
-        sql.Where(New TField("Emp_Id"), Comparador.Igual, New TValue(_Cols.Emp_Id))
+        sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If sql.Open() Then
             ' With no salesperson yet for the company, MAX returns null and numbering starts at 1.
             If IsDBNull(sql.Data.Rows(0).Item("Maximo")) Then

@@ -45,13 +45,13 @@ Partial Public Class TDespacho
             ' Both tables are listed in From and joined through Where, so lots without an
             ' Articulo_Info row for the same company are left out.
             vSelect.From(New TFrom("Articulo_Info", "B", True))
-            vSelect.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-            vSelect.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TField("B", "Emp_Id"))
-            vSelect.Where(New TField("A", "CEDI_Id"), TOperador.Igual, New TValue(_Cols.CEDI_Id))
-            vSelect.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-            vSelect.Where(New TField("A", "Pedido_Id"), TOperador.Igual, New TValue(_Cols.Pedido_Id))
-            vSelect.Where(New TField("A", "SubPedido_Id"), TOperador.Igual, New TValue(_Cols.SubPedido_Id))
-            vSelect.Where(New TField("A", "Articulo_Id"), TOperador.Igual, New TField("B", "Articulo_Id"))
+            vSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            vSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            vSelect.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            vSelect.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            vSelect.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+            vSelect.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
+            vSelect.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             If vSelect.Open Then
                 If vSelect.RowCount > 0 Then
                     _Eof = False '<------------------- Cambio de estado del cursor
@@ -88,8 +88,8 @@ Partial Public Class TDespacho
 
             'Inicio del JOIN, Tabla con el que inicia el Join
             Dim vJoin As New TJoin(TTipoJoin.Left, "Articulo_Info", "B", True)
-            vJoin.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TField("B", "Emp_Id"))
-            vJoin.Where(New TField("A", "Articulo_Id"), TOperador.Igual, New TField("B", "Articulo_Id"))
+            vJoin.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
+            vJoin.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
 
             vSelect.Selected(New TField("A", "Articulo_Id"))
             vSelect.Selected(New TField("B", "Articulo_Nombre"))
@@ -103,13 +103,13 @@ Partial Public Class TDespacho
             vSelect.Selected(New TField("B", "Articulo_Codigo_Principal"))
             vSelect.From(New TFrom("Inv_Despacho_Detalle_Lote", "A", True))
             vSelect.From(vJoin)
-            vSelect.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-            vSelect.Where(New TField("A", "CEDI_Id"), TOperador.Igual, New TValue(_Cols.CEDI_Id))
-            vSelect.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-            vSelect.Where(New TField("A", "Pedido_Id"), TOperador.Igual, New TValue(_Cols.Pedido_Id))
+            vSelect.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            vSelect.Where(New TField("A", "CEDI_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+            vSelect.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            vSelect.Where(New TField("A", "Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
             ' No article filter, so this returns the lots of every article in the subpedido. No
             ' rows gives an empty table, while a failure gives Nothing.
-            vSelect.Where(New TField("A", "SubPedido_Id"), TOperador.Igual, New TValue(_Cols.SubPedido_Id))
+            vSelect.Where(New TField("A", "SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
 
             If vSelect.Open Then
                 'Agregamos los datos a la propiedad "Data"
@@ -138,12 +138,12 @@ Partial Public Class TDespacho
                 Dim vDelete As New TDelete(_Transaccion.Conexion)
                 Dim vInsert As New TInsert(_Transaccion.Conexion)
                 vDelete.Table = "Inv_Despacho_Detalle_Lote"
-                vDelete.Where(New TField("Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-                vDelete.Where(New TField("Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-                vDelete.Where(New TField("Cedi_Id"), TOperador.Igual, New TValue(_Cols.CEDI_Id))
-                vDelete.Where(New TField("Pedido_Id"), TOperador.Igual, New TValue(_Cols.Pedido_Id))
-                vDelete.Where(New TField("SubPedido_Id"), TOperador.Igual, New TValue(_Cols.SubPedido_Id))
-                vDelete.Where(New TField("Articulo_id"), TOperador.Igual, New TValue(pArticulo_Id))
+                vDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                vDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                vDelete.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+                vDelete.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+                vDelete.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
+                vDelete.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
                 ' Delete-then-insert replaces the article's lot lines. If an insert fails, the
                 ' delete and any earlier inserts have already run on the shared connection; only a
                 ' rollback by the caller's transaction undoes them.
@@ -200,12 +200,12 @@ Partial Public Class TDespacho
                 Dim vDelete As New TDelete(_Transaccion.Conexion)
                 Dim vInsert As New TInsert(_Transaccion.Conexion)
                 vDelete.Table = "Inv_Despacho_Detalle_Lote"
-                vDelete.Where(New TField("Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-                vDelete.Where(New TField("Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-                vDelete.Where(New TField("Cedi_Id"), TOperador.Igual, New TValue(_Cols.CEDI_Id))
-                vDelete.Where(New TField("Pedido_Id"), TOperador.Igual, New TValue(_Cols.Pedido_Id))
-                vDelete.Where(New TField("SubPedido_Id"), TOperador.Igual, New TValue(_Cols.SubPedido_Id))
-                vDelete.Where(New TField("Articulo_id"), TOperador.Igual, New TValue(pArticulo_Id))
+                vDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+                vDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                vDelete.Where(New TField("Cedi_Id"), OperadoresFiltros.Igual, New TValue(_Cols.CEDI_Id))
+                vDelete.Where(New TField("Pedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Pedido_Id))
+                vDelete.Where(New TField("SubPedido_Id"), OperadoresFiltros.Igual, New TValue(_Cols.SubPedido_Id))
+                vDelete.Where(New TField("Articulo_id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
                 ' Same delete-then-insert as the private version, with the same partial-write
                 ' risk. Each row's Articulo_Id comes from DataMatrix, and an unparsable expiry
                 ' throws and returns False.
@@ -277,11 +277,11 @@ Partial Public Class TDespacho
         qUpdate.SetValue("Factura_Num_Contingencia", New TValue(pRow.Item("Factura_Id")))
         ' pRow must have Emp_Id, TipoDoc_id, Suc_Id, Caja_Id and Factura_Id columns. DataRow.Item
         ' throws for a missing one.
-        qUpdate.Where(New TField("Emp_id"), TOperador.Igual, New TValue(pRow.Item("Emp_Id")))
-        qUpdate.Where(New TField("TipoDoc_Id"), TOperador.Igual, New TValue(pRow.Item("TipoDoc_id")))
-        qUpdate.Where(New TField("Suc_Id"), TOperador.Igual, New TValue(pRow.Item("Suc_Id")))
-        qUpdate.Where(New TField("Caja_Id"), TOperador.Igual, New TValue(pRow.Item("Caja_Id")))
-        qUpdate.Where(New TField("Factura_Id"), TOperador.Igual, New TValue(pRow.Item("Factura_Id")))
+        qUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(pRow.Item("Emp_Id")))
+        qUpdate.Where(New TField("TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(pRow.Item("TipoDoc_id")))
+        qUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pRow.Item("Suc_Id")))
+        qUpdate.Where(New TField("Caja_Id"), OperadoresFiltros.Igual, New TValue(pRow.Item("Caja_Id")))
+        qUpdate.Where(New TField("Factura_Id"), OperadoresFiltros.Igual, New TValue(pRow.Item("Factura_Id")))
         If qUpdate.Execute Then
             ' No matching row gives False rather than an exception, which is what sends the caller
             ' on to the next header table.

@@ -61,9 +61,9 @@ Public Class TEcoNivel2
 
             ' A region is keyed by company, region id and parent id together. The parent cannot be
             ' changed here because it is part of the filter.
-            lUpdate.Where(New TField("Emp_id"), TOperator.Igual, New TValue(_Cols.Emp_Id))
-            lUpdate.Where(New TField("Nivel2_id"), TOperator.Igual, New TValue(_Cols.Nivel2_Id))
-            lUpdate.Where(New TField("Nivel1_id"), TOperator.Igual, New TValue(_Cols.Nivel1_Id))
+            lUpdate.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lUpdate.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_Id))
+            lUpdate.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_Id))
 
             If lUpdate.Execute Then
                 Return True
@@ -86,9 +86,9 @@ Public Class TEcoNivel2
             Dim lDelete As New TDelete(_Transaccion.Conexion)
 
             lDelete.Table = "Eco_Nivel2"
-            lDelete.Where(New TField("Emp_id"), TOperator.Igual, New TValue(_Cols.Emp_Id))
-            lDelete.Where(New TField("Nivel2_id"), TOperator.Igual, New TValue(_Cols.Nivel2_Id))
-            lDelete.Where(New TField("Nivel1_id"), TOperator.Igual, New TValue(_Cols.Nivel1_Id))
+            lDelete.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lDelete.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_Id))
+            lDelete.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_Id))
 
             If lDelete.Execute Then ' ejecutamos la sentencia
                 Return True
@@ -112,9 +112,9 @@ Public Class TEcoNivel2
             lQuery.Selected(New TField("A", "Nivel2_Nombre"))
             lQuery.Selected(New TField("A", "Nivel1_id"))
             lQuery.From(New TFrom("Eco_Nivel2", "A", True))
-            lQuery.Where(New TField("Emp_id"), TOperator.Igual, New TValue(_Cols.Emp_Id))
-            lQuery.Where(New TField("Nivel2_id"), TOperator.Igual, New TValue(_Cols.Nivel2_Id))
-            lQuery.Where(New TField("Nivel1_id"), TOperator.Igual, New TValue(_Cols.Nivel1_Id))
+            lQuery.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            lQuery.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel2_Id))
+            lQuery.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(_Cols.Nivel1_Id))
 
             ' On success only the first row is loaded into _Cols. When nothing matches, _Eof is
             ' set and _Cols is reset, so stale values are not left behind.
@@ -162,14 +162,14 @@ Public Class TEcoNivel2
             LQuery.Selected(New TField("A", "Nivel2_id", "Id"))
             LQuery.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             LQuery.From(New TFrom("Eco_Nivel2", "A", True))
-            LQuery.Where(New TField("A", "Emp_id"), TOperator.Igual, New TValue(Param.Empresa))
-            LQuery.Where(New TField("A", "Nivel1_id"), TOperator.Igual, New TValue(Param.Nivel1))
+            LQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            LQuery.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(Param.Nivel1))
             ' Nombre does a pattern match on the name. Codigo compares the id with the text held
             ' in Param.Nombre. Any other filter type limits only by company and parent.
             If Param.TipoFiltro = TParam.Nombre Then
-                LQuery.Where(New TField("A", "Nivel2_Nombre"), TOperator.Parecido, New TConjunto(Param.Nombre))
+                LQuery.Where(New TField("A", "Nivel2_Nombre"), OperadoresFiltros.Parecido, New TConjunto(Param.Nombre))
             ElseIf Param.TipoFiltro = TParam.Codigo Then
-                LQuery.Where(New TField("A", "Nivel2_id"), TOperator.Igual, New TValue(Param.Nombre))
+                LQuery.Where(New TField("A", "Nivel2_id"), OperadoresFiltros.Igual, New TValue(Param.Nombre))
             End If
 
             LQuery.OrdenBy(New TField("A", "Nivel2_Nombre"), TipoOrden.Ascendente)
@@ -205,8 +205,8 @@ Public Class TEcoNivel2
             LQuery.Selected(New TField("A", "Nivel2_id", "Id"))
             LQuery.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             LQuery.From(New TFrom("Eco_Nivel2", "A", True))
-            LQuery.Where(New TField("A", "Emp_id"), TOperator.Igual, New TValue(pEmp_Id))
-            LQuery.Where(New TField("A", "Nivel1_id"), TOperator.Igual, New TValue(pNivel1_Id))
+            LQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            LQuery.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(pNivel1_Id))
 
             ' No order is applied here, so the rows come back in whatever order the database
             ' returns.
@@ -246,8 +246,8 @@ Public Class TEcoNivel2
             LUpdate.Clear()
             LUpdate.SetValue("Nivel2_Estado", New TValue("I"))
             LUpdate.Table = "Eco_Nivel2"
-            LUpdate.Where(New TField("Emp_Id"), TOperator.Igual, New TValue(pEmp_Id))
-            LUpdate.Where(New TField("Nivel2_Estado"), TOperator.Igual, New TValue("A"))
+            LUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            LUpdate.Where(New TField("Nivel2_Estado"), OperadoresFiltros.Igual, New TValue("A"))
             ' This deactivation must run before the loop; if it ran after, it would also switch
             ' off the regions just reactivated.
             If Not LUpdate.Execute() Then
@@ -263,9 +263,9 @@ Public Class TEcoNivel2
                 LUpdate.Table = "Eco_Nivel2"
                 LUpdate.SetValue("Nivel2_Nombre", New TValue(Nivel2.Nombre))
                 LUpdate.SetValue("Nivel2_Estado", New TValue("A"))
-                LUpdate.Where(New TField("Emp_Id"), TOperator.Igual, New TValue(pEmp_Id))
-                LUpdate.Where(New TField("Nivel2_id"), TOperator.Igual, New TValue(Nivel2.Nivel2_id))
-                LUpdate.Where(New TField("Nivel1_id"), TOperator.Igual, New TValue(Nivel2.Nivel1_id))
+                LUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                LUpdate.Where(New TField("Nivel2_id"), OperadoresFiltros.Igual, New TValue(Nivel2.Nivel2_id))
+                LUpdate.Where(New TField("Nivel1_id"), OperadoresFiltros.Igual, New TValue(Nivel2.Nivel1_id))
 
                 If LUpdate.Execute() Then
 
@@ -312,9 +312,9 @@ Public Class TEcoNivel2
             Dim LListEcoNivel2 As New System.Collections.Generic.List(Of TRegEcoNivel2)
             Dim LJoin As New TJoin(TTipoJoin.Left, "Eco_Sucursal ", "B", True)
             With LJoin
-                .Where(New TField("B", "Emp_Id"), TOperator.Igual, New TField("A", "Emp_id"))
-                .Where(New TField("B", "Nivel1_id"), TOperator.Igual, New TField("A", "Nivel1_id"))
-                .Where(New TField("B", "Nivel2_id"), TOperator.Igual, New TField("A", "Nivel2_id"))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_id"))
+                .Where(New TField("B", "Nivel1_id"), OperadoresFiltros.Igual, New TField("A", "Nivel1_id"))
+                .Where(New TField("B", "Nivel2_id"), OperadoresFiltros.Igual, New TField("A", "Nivel2_id"))
             End With
 
             Dim LQuery As New TQuery(_Transaccion.Conexion)
@@ -324,12 +324,12 @@ Public Class TEcoNivel2
             LQuery.Selected(New TField("A", "Nivel2_Nombre", "Nombre"))
             LQuery.From(New TFrom("Eco_Nivel2", "A", True))
             LQuery.From(LJoin)
-            LQuery.Where(New TField("A", "Emp_id"), TOperator.Igual, New TValue(pEmp_Id))
-            LQuery.Where(New TField("A", "Nivel1_id"), TOperator.Igual, New TValue(pNivel1_Id))
+            LQuery.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            LQuery.Where(New TField("A", "Nivel1_id"), OperadoresFiltros.Igual, New TValue(pNivel1_Id))
             ' These conditions on B drop the rows the left join leaves without a store, so only
             ' regions with at least one active store offering in-store pickup are returned.
-            LQuery.Where(New TField("B", "Suc_Activo"), TOperator.Igual, New TValue(1))
-            LQuery.Where(New TField("B", "Suc_Eco_RecogerTienda"), TOperator.Igual, New TValue(1))
+            LQuery.Where(New TField("B", "Suc_Activo"), OperadoresFiltros.Igual, New TValue(1))
+            LQuery.Where(New TField("B", "Suc_Eco_RecogerTienda"), OperadoresFiltros.Igual, New TValue(1))
             LQuery.OrdenBy(New TField("A", "Nivel2_Nombre"), TipoOrden.Ascendente)
             If LQuery.Open Then
                 If LQuery.RowCount > 0 Then
@@ -376,7 +376,7 @@ Public Class TEcoNivel2
         Dim lQuery As New TQuery(_Transaccion.Conexion)
         lQuery.Selected(New TMax(New TField("A", "Nivel2_id"), "Maximo"))
         lQuery.From(New TFrom("Eco_Nivel2", "A", True))
-        lQuery.Where(New TField("Emp_id"), TOperator.Igual, New TValue(_Cols.Emp_Id))
+        lQuery.Where(New TField("Emp_id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
         If lQuery.Open Then
             If IsDBNull(lQuery.Data.Rows(0).Item("Maximo")) Then
                 Return 1

@@ -56,16 +56,16 @@ Public Class TEcoOrden
         Try
 
             Dim JTmp1 As New TJoin(TTipoJoin.Left, "Eco_Venta_Detalle", "B", True)
-            JTmp1.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
+            JTmp1.Where(New TField("A", "Venta_Id"), OperadoresFiltros.Igual, New TField("B", "Venta_Id"))
 
             Dim JTmp2 As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "C", True)
-            JTmp2.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
+            JTmp2.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             Dim JTmp4 As New TJoin(TTipoJoin.Left, "Eco_Venta_Pago", "D", True)
-            JTmp4.Where(New TField("A", "Venta_id"), TOperador.Igual, New TField("D", "Venta_id"))
+            JTmp4.Where(New TField("A", "Venta_id"), OperadoresFiltros.Igual, New TField("D", "Venta_id"))
 
             Dim JTmp5 As New TJoin(TTipoJoin.Left, "Eco_Tipo_Tarjeta", "E", True)
-            JTmp5.Where(New TField("D", "Tipo_Id"), TOperador.Igual, New TField("E", "Tipo_Id"))
+            JTmp5.Where(New TField("D", "Tipo_Id"), OperadoresFiltros.Igual, New TField("E", "Tipo_Id"))
 
             Dim SelEstados As New TQuery(_Transaccion.Conexion)
 
@@ -103,10 +103,10 @@ Public Class TEcoOrden
             SelEstados.From(JTmp4)
             SelEstados.From(JTmp2)
             SelEstados.From(JTmp5)
-            SelEstados.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(pEmp_Id))
-            SelEstados.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(pSuc_Id))
-            SelEstados.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TValue(pVenta_Id))
-            SelEstados.Where(New TField("A", "Socio_Id"), TOperador.Igual, New TValue(pSocio_Id))
+            SelEstados.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            SelEstados.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            SelEstados.Where(New TField("A", "Venta_Id"), OperadoresFiltros.Igual, New TValue(pVenta_Id))
+            SelEstados.Where(New TField("A", "Socio_Id"), OperadoresFiltros.Igual, New TValue(pSocio_Id))
 
             Dim SelTmp As New TQuery(_Transaccion.Conexion)
             With SelTmp
@@ -139,7 +139,7 @@ Public Class TEcoOrden
                 .Selected(New TField("tmp", "Venta_Gasto_Monto"))
                 .Selected(New TField("tmp", "Tipo_Nombre"))
                 .From(New TFrom(SelEstados, "tmp"))
-                .Where(New TField("id"), TOperador.Igual, New TValue(1))
+                .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
             If SelTmp.Open Then
@@ -201,7 +201,7 @@ Public Class TEcoOrden
             Dim Lst As New List(Of TRegEcoOrden)
 
             Dim JOrdenPago As New TJoin(TTipoJoin.Left, "Eco_Venta_Pago", "B", True)
-            JOrdenPago.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
+            JOrdenPago.Where(New TField("A", "Venta_Id"), OperadoresFiltros.Igual, New TField("B", "Venta_Id"))
 
 
             Dim SelOrden As New TQuery(_Transaccion.Conexion)
@@ -213,9 +213,9 @@ Public Class TEcoOrden
             SelOrden.Selected(New TField("B", "Pago_Monto"))
             SelOrden.From(New TFrom("Eco_Venta_Encabezado", "A", True))
             SelOrden.From(JOrdenPago)
-            SelOrden.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-            SelOrden.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-            SelOrden.Where(New TField("A", "Socio_Id"), TOperador.Igual, New TValue(_Cols.Socio_Id))
+            SelOrden.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            SelOrden.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            SelOrden.Where(New TField("A", "Socio_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Socio_Id))
 
             If SelOrden.Open Then
                 If SelOrden.RowCount > 0 Then
@@ -263,8 +263,8 @@ Public Class TEcoOrden
                 .SetValue("Calificacion_Puntuacion", New TValue(pPuntuacion))
                 .SetValue("Calificacion_Comentario", New TValue(pComentario))
                 .SetValue("Calificacion_Fecha", New TField("GETDATE()"))
-                .Where(New TField("Venta_id"), TOperador.Igual, New TValue(_Cols.Venta_Id))
-                .Where(New TField("Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Venta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Venta_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                 If Not .Execute Then
                     Throw New Exception(UpdDetalle.MSG_Error)
                 End If
@@ -282,9 +282,9 @@ Public Class TEcoOrden
                     .SetValue("AXS_Calificacion_Puntuacion", New TField("AXS_Calificacion_Puntuacion + " & pDiferenciaPuntuacuion))
                 End If
 
-                .Where(New TField("Emp_Id"), TOperador.Igual, New TValue(Col.Emp_Id))
-                .Where(New TField("Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-                .Where(New TField("Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Col.Emp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                 If Not .Execute Then
                     Throw New Exception(UpdEmpSuc.MSG_Error)
                 End If
@@ -308,8 +308,8 @@ Public Class TEcoOrden
             QCalificacion.Selected(New TField("Calificacion_Puntuacion"))
             QCalificacion.Selected(New TField("Calificacion_Comentario"))
             QCalificacion.From(New TFrom("Eco_Venta_Detalle", True))
-            QCalificacion.Where(New TField("Venta_id"), TOperador.Igual, New TValue(_Cols.Venta_Id))
-            QCalificacion.Where(New TField("Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
+            QCalificacion.Where(New TField("Venta_id"), OperadoresFiltros.Igual, New TValue(_Cols.Venta_Id))
+            QCalificacion.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If QCalificacion.Open Then
                 If QCalificacion.RowCount > 0 Then
 
@@ -340,9 +340,9 @@ Public Class TEcoOrden
             QEmpSuc.Selected(New TField("ROUND(convert(decimal(18,3), A.AXS_Calificacion_Puntuacion) / case when A.AXS_Calificacion_Cantidad = 0 then 1 else A.AXS_Calificacion_Cantidad end, 0) Total"))
             QEmpSuc.Selected(New TField("A", "AXS_Calificacion_Cantidad"))
             QEmpSuc.From(New TFrom("Eco_Articulo_x_Sucursal", "A", True))
-            QEmpSuc.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-            QEmpSuc.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
-            QEmpSuc.Where(New TField("A", "Articulo_Id"), TOperador.Igual, New TValue(_Cols.Articulo_Id))
+            QEmpSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            QEmpSuc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            QEmpSuc.Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
             If QEmpSuc.Open Then
                 If QEmpSuc.RowCount > 0 Then
 
@@ -374,8 +374,8 @@ Public Class TEcoOrden
             QEmpSuc.Selected(New TField("A", "AXS_Calificacion_Cantidad"))
             QEmpSuc.Selected(New TField("A", "Articulo_Id"))
             QEmpSuc.From(New TFrom("Eco_Articulo_x_Sucursal", "A", True))
-            QEmpSuc.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(_Cols.Emp_Id))
-            QEmpSuc.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(_Cols.Suc_Id))
+            QEmpSuc.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            QEmpSuc.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
 
             If QEmpSuc.Open Then
                 If QEmpSuc.RowCount > 0 Then
@@ -406,16 +406,16 @@ Public Class TEcoOrden
             Dim Lst As New List(Of TRegEcoOrden)
 
             Dim JDetalle As New TJoin(TTipoJoin.Left, "Eco_Venta_Detalle", "B", True)
-            JDetalle.Where(New TField("A", "Venta_Id"), TOperador.Igual, New TField("B", "Venta_Id"))
+            JDetalle.Where(New TField("A", "Venta_Id"), OperadoresFiltros.Igual, New TField("B", "Venta_Id"))
 
             Dim JImagenes As New TJoin(TTipoJoin.Left, "Eco_Articulo_Imagenes", "C", True)
-            JImagenes.Where(New TField("B", "Articulo_Id"), TOperador.Igual, New TField("C", "Articulo_Id"))
+            JImagenes.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
 
             Dim JEmpSuc As New TJoin(TTipoJoin.Left, "Eco_Articulo_x_Sucursal", "D", True)
             With JEmpSuc
-                .Where(New TField("D", "Emp_Id"), TOperador.Igual, New TField("A", "Emp_Id"))
-                .Where(New TField("D", "Suc_Id"), TOperador.Igual, New TField("A", "Suc_Id"))
-                .Where(New TField("D", "Articulo_Id"), TOperador.Igual, New TField("B", "Articulo_Id"))
+                .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+                .Where(New TField("D", "Articulo_Id"), OperadoresFiltros.Igual, New TField("B", "Articulo_Id"))
             End With
 
             Dim SelTmp As New TQuery(_Transaccion.Conexion)
@@ -432,7 +432,7 @@ Public Class TEcoOrden
                 .From(JDetalle)
                 .From(JImagenes)
                 .From(JEmpSuc)
-                .Where(New TField("A", "Venta_id"), TOperador.Igual, New TValue(pVenta_Id))
+                .Where(New TField("A", "Venta_id"), OperadoresFiltros.Igual, New TValue(pVenta_Id))
             End With
 
             Dim SelFinal As New TQuery(_Transaccion.Conexion)
@@ -446,7 +446,7 @@ Public Class TEcoOrden
                 .Selected(New TField("tmp", "Ubicacion_Id"))
                 .Selected(New TField("tmp", "Suc_Id_PUP"))
                 .From(New TFrom(SelTmp, "tmp"))
-                .Where(New TField("id"), TOperador.Igual, New TValue(1))
+                .Where(New TField("id"), OperadoresFiltros.Igual, New TValue(1))
             End With
 
             If SelFinal.Open AndAlso SelFinal.RowCount > 0 Then

@@ -53,8 +53,8 @@ Public Class TExp_Suborden_Encabezado
             vSql = New TQuery(Me._Transaccion.Conexion)
 
             vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
-            vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
-            vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
+            vJoin.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
+            vJoin.Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
 
             With vSql
                 .Selected(New TField("A", "Emp_Id"))
@@ -73,10 +73,10 @@ Public Class TExp_Suborden_Encabezado
                 .From(New TFrom("Exp_Suborden_Encabezado", "A", True))
                 .From(vJoin)
 
-                .Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "Suc_Id"), TOperadores.Igual, New TValue(Me._Cols.Suc_Id))
-                .Where(New TField("A", "Orden_Id"), TOperadores.Igual, New TValue(Me._Cols.Orden_Id))
-                .Where(New TField("A", "CC_ID"), TOperadores.Igual, New TValue(Me._Cols.CC_ID))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Orden_Id))
+                .Where(New TField("A", "CC_ID"), OperadoresFiltros.Igual, New TValue(Me._Cols.CC_ID))
 
             End With
 
@@ -129,8 +129,8 @@ Public Class TExp_Suborden_Encabezado
             vSql = New TQuery(Me._Transaccion.Conexion)
 
             vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
-            vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
-            vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
+            vJoin.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
+            vJoin.Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
 
             With vSql
                 .Selected(New TField("A", "Emp_Id"))
@@ -149,9 +149,9 @@ Public Class TExp_Suborden_Encabezado
                 .From(New TFrom("Exp_Suborden_Encabezado", "A", True))
                 .From(vJoin)
 
-                .Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("A", "Orden_Id"), TOperadores.Igual, New TValue(pOrdenId))
-                .Where(New TField("A", "CC_ID"), TOperadores.Igual, New TValue(Me._Cols.CC_ID))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(pOrdenId))
+                .Where(New TField("A", "CC_ID"), OperadoresFiltros.Igual, New TValue(Me._Cols.CC_ID))
 
             End With
 
@@ -212,8 +212,8 @@ Public Class TExp_Suborden_Encabezado
             vSql = New TQuery(Me._Transaccion.Conexion)
 
             vJoin = New TJoin(TTipoJoin.Left, "Exp_Estatus", "ES", True)
-            vJoin.Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TField("ES", "Emp_Id"))
-            vJoin.Where(New TField("A", "Estatus_id"), TOperadores.Igual, New TField("ES", "Estatus_id"))
+            vJoin.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("ES", "Emp_Id"))
+            vJoin.Where(New TField("A", "Estatus_id"), OperadoresFiltros.Igual, New TField("ES", "Estatus_id"))
 
             With vSql
                 .Selected(New TField("A", "Emp_Id"))
@@ -232,26 +232,26 @@ Public Class TExp_Suborden_Encabezado
                 .From(New TFrom("Exp_Suborden_Encabezado", "A", True))
                 .From(vJoin)
 
-                .Where(New TField("A", "Emp_Id"), TOperadores.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
                 'Orden
                 If Me._Cols.Orden_Id > 0 Then
                     ' With an order given, the status filter uses Como and only applies when the
                     ' text is not blank, so a blank string returns every status of the order.
-                    .Where(New TField("A", "Orden_Id"), TOperadores.Igual, New TValue(Me._Cols.Orden_Id))
+                    .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Orden_Id))
                     'Estados orden
                     If pEstados_Orden.Trim.Length > 0 Then
-                        .Where(New TField("A", "Estatus_Id"), TOperadores.Parecido, New TValue(pEstados_Orden))
+                        .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.Parecido, New TValue(pEstados_Orden))
                     End If
                 Else
                     '   -Estados orden
-                    .Where(New TField("A", "Estatus_Id"), TOperadores.En, New TConjunto(pEstados_Orden))
+                    .Where(New TField("A", "Estatus_Id"), OperadoresFiltros.En, New TConjunto(pEstados_Orden))
                 End If
                 ' Without an order, the status set filter always applies, even when pEstados_Orden
                 ' is blank.
-                .Where(New TField("A", "CC_ID"), TOperadores.Igual, New TValue(Me._Cols.CC_ID))
+                .Where(New TField("A", "CC_ID"), OperadoresFiltros.Igual, New TValue(Me._Cols.CC_ID))
                 '   -Sucursal
                 If Me._Cols.Suc_Id > 0 Then
-                    .Where(New TField("A", "Suc_Id"), TOperadores.Igual, New TValue(Me._Cols.Suc_Id))
+                    .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
                 End If
 
             End With
@@ -310,10 +310,10 @@ Public Class TExp_Suborden_Encabezado
             ' hidden.
             vUpdate.SetValue("Estatus_Id", New TValue("B"))
 
-            vUpdate.Where(New TField("Emp_Id"), TOperadores.Igual, New TValue(pEmp_Id))
-            vUpdate.Where(New TField("Suc_Id"), TOperadores.Igual, New TValue(pSuc_Id))
-            vUpdate.Where(New TField("Orden_Id"), TOperadores.Igual, New TValue(pOrden_Id))
-            vUpdate.Where(New TField("CC_ID"), TOperadores.Igual, New TValue(pCC_Id))
+            vUpdate.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+            vUpdate.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+            vUpdate.Where(New TField("Orden_Id"), OperadoresFiltros.Igual, New TValue(pOrden_Id))
+            vUpdate.Where(New TField("CC_ID"), OperadoresFiltros.Igual, New TValue(pCC_Id))
 
             If vUpdate.Execute Then
                 Return True
@@ -352,10 +352,10 @@ Public Class TExp_Suborden_Encabezado
 
                 ' All sub-orders that match the four keys get the same status and the same
                 ' timestamp.
-                .Where(New TField("Emp_Id"), TOperadores.Igual, New TValue(pEmp_Id))
-                .Where(New TField("Suc_Id"), TOperadores.Igual, New TValue(pSuc_Id))
-                .Where(New TField("Orden_Id"), TOperadores.Igual, New TValue(pOrden_Id))
-                .Where(New TField("CC_ID"), TOperadores.Igual, New TValue(pCC_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("Orden_Id"), OperadoresFiltros.Igual, New TValue(pOrden_Id))
+                .Where(New TField("CC_ID"), OperadoresFiltros.Igual, New TValue(pCC_Id))
 
             End With
 

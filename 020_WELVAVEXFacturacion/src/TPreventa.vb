@@ -367,13 +367,13 @@ Partial Public Class TPreventa
             q.Selected(New TField("A", "Factura_Total"))
             q.Selected(New TField("A", "PreFactura_id"))
             q.From(New TFrom("Factura_Encabezado", "A", True))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), TOperador.Igual, New TValue(Me._Cols.Emp_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
             ' The document type is always Preventa. Any TipoDoc_id held in _Cols is ignored
             ' here.
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), TOperador.Igual, New TValue(WELVAVEX.AccesoTablas.TTipoDoc.Preventa))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), TOperador.Igual, New TValue(Me._Cols.Caja_Id))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), TOperador.Igual, New TValue(Me._Cols.Factura_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(WELVAVEX.AccesoTablas.TTipoDoc.Preventa))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Factura_Id))
             If q.Open Then
                 If q.RowCount > 0 Then
                     Me._Eof = False
@@ -439,11 +439,11 @@ Partial Public Class TPreventa
             q.Selected(New TField("A", "Factura_Total"))
             q.Selected(New TField("A", "PreFactura_id"))
             q.From(New TFrom("Factura_Encabezado", "A", True))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), TOperador.Igual, New TValue(Me._Cols.Emp_Id))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), TOperador.Igual, New TValue(WELVAVEX.AccesoTablas.TTipoDoc.Preventa))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), TOperador.Igual, New TValue(Me._Cols.Caja_Id))
-            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), TOperador.Igual, New TValue(Me._Cols.Factura_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "TipoDoc_id"), OperadoresFiltros.Igual, New TValue(WELVAVEX.AccesoTablas.TTipoDoc.Preventa))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Caja_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Caja_Id))
+            q.Where(New WELVAVEX.AccesoDatos.TField("A", "Factura_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Factura_Id))
             If q.Open Then
                 ' Eof is True for zero rows, while the method still reports success.
                 Me._Eof = q.RowCount <= 0
@@ -478,13 +478,13 @@ Partial Public Class TPreventa
             With UP
                 .Table = "PV_Preventa_Encabezado"
                 .SetValue("Estado", New TValue(pEstado))
-                .Where(New TField("Emp_Id"), TOperador.Igual, New TValue(Me._Cols.Emp_Id))
-                .Where(New TField("TipoDoc_id"), TOperador.Igual, New TValue(Me._Cols.TipoDoc_id))
-                .Where(New TField("Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
-                .Where(New TField("Preventa_Id"), TOperador.Igual, New TValue(Me._Cols.Preventa_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+                .Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(Me._Cols.TipoDoc_id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+                .Where(New TField("Preventa_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Preventa_Id))
                 ' Only rows whose current Estado is 3 or 2 are changed. RowAfected is not
                 ' checked, so matching no row still returns an empty string.
-                .Where(New TField("Estado"), TOperador.En, New TConjunto("3,2"))
+                .Where(New TField("Estado"), OperadoresFiltros.En, New TConjunto("3,2"))
 
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
@@ -537,10 +537,10 @@ Partial Public Class TPreventa
             With UP
                 .Table = "PV_Preventa_Encabezado"
                 .SetValue("Estado", New TValue(3))
-                .Where(New TField("Emp_Id"), TOperador.Igual, New TValue(pEmp_Id))
-                .Where(New TField("TipoDoc_id"), TOperador.Igual, New TValue(pTipoDoc_id))
-                .Where(New TField("Suc_Id"), TOperador.Igual, New TValue(pSuc_Id))
-                .Where(New TField("Preventa_Id"), TOperador.Igual, New TValue(pPreventa_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("Preventa_Id"), OperadoresFiltros.Igual, New TValue(pPreventa_Id))
 
                 If .Execute Then
                     ' If no row matched the keys, the update counts as a failure. The
@@ -594,10 +594,10 @@ Partial Public Class TPreventa
             With UP
                 .Table = "PV_Preventa_Encabezado"
                 .SetValue("Estado", New TValue(0))
-                .Where(New TField("Emp_Id"), TOperador.Igual, New TValue(pEmp_Id))
-                .Where(New TField("TipoDoc_id"), TOperador.Igual, New TValue(pTipoDoc_id))
-                .Where(New TField("Suc_Id"), TOperador.Igual, New TValue(pSuc_Id))
-                .Where(New TField("Preventa_Id"), TOperador.Igual, New TValue(pPreventa_Id))
+                .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
+                .Where(New TField("TipoDoc_id"), OperadoresFiltros.Igual, New TValue(pTipoDoc_id))
+                .Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(pSuc_Id))
+                .Where(New TField("Preventa_Id"), OperadoresFiltros.Igual, New TValue(pPreventa_Id))
 
                 If .Execute Then
                     If .RowAfected > 0 Then
@@ -641,11 +641,11 @@ Partial Public Class TPreventa
             q.Selected(New TField("A", "Preventa_Articulos"))
             q.Selected(New TField("A", "Preventa_Total"))
             q.From(New TFrom("PV_Preventa_Encabezado", "A", True))
-            q.Where(New TField("A", "Emp_Id"), TOperador.Igual, New TValue(Me._Cols.Emp_Id))
-            q.Where(New TField("A", "Suc_Id"), TOperador.Igual, New TValue(Me._Cols.Suc_Id))
-            If pPorTipoDoc Then q.Where(New TField("A", "TipoDoc_Id"), TOperador.Igual, New TValue(Me._Cols.TipoDoc_id))
-            If pPreventa_Id > 0 Then q.Where(New TField("A", "Preventa_Id"), TOperador.Igual, New TValue(pPreventa_Id))
-            If pSoloPendientes Then q.Where(New TField("A", "Estado"), TOperador.En, New TConjunto("0,1"))
+            q.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
+            q.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Suc_Id))
+            If pPorTipoDoc Then q.Where(New TField("A", "TipoDoc_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.TipoDoc_id))
+            If pPreventa_Id > 0 Then q.Where(New TField("A", "Preventa_Id"), OperadoresFiltros.Igual, New TValue(pPreventa_Id))
+            If pSoloPendientes Then q.Where(New TField("A", "Estado"), OperadoresFiltros.En, New TConjunto("0,1"))
             q.OrdenBy(New TField("A", "Preventa_Fecha"), TipoOrden.Ascendente)
             If q.Open Then
                 Me._Eof = q.RowCount <= 0
