@@ -55,7 +55,7 @@ Partial Public Class TDespacho
         End If
 
         'Verificaciones previas para facturar
-        If _ParamEmpresa.Param.Formato_Pais = TFormato_Pais.PaisSV Or _ParamEmpresa.Param.Formato_Pais = TFormato_Pais.PaisOtro Then '----------------------------------------------------------------------------------------------------------------------
+        If _ParamEmpresa.Param.Formato_Pais = TFormatoPais.PaisSV Or _ParamEmpresa.Param.Formato_Pais = TFormatoPais.PaisOtro Then '----------------------------------------------------------------------------------------------------------------------
             'Determina el subdocumento que se va a facturar SV o Otro Pais
             '----------------------------------------------------------------------------------------------------------------------
             _Subdocumento.Col.Emp_Id = _Cols.Emp_Id
@@ -428,7 +428,7 @@ Partial Public Class TDespacho
         '----------------------------------------------------------------------------------
         'Obtener datos para facturar
         '----------------------------------------------------------------------------------
-        If _ParamEmpresa.Param.Formato_Pais = TFormato_Pais.PaisSV Or _ParamEmpresa.Param.Formato_Pais = TFormato_Pais.PaisOtro Then '-------------------------------------------
+        If _ParamEmpresa.Param.Formato_Pais = TFormatoPais.PaisSV Or _ParamEmpresa.Param.Formato_Pais = TFormatoPais.PaisOtro Then '-------------------------------------------
             '----------------------------------------------------------------------------------------------------------------------------------------------------------------
             'Asociar los datos de la resolucion con la que se va a facturar
             '----------------------------------------------------------------------------------------------------------------------------------------------------------------
@@ -445,7 +445,7 @@ Partial Public Class TDespacho
             Inicializar_Fact_Encabezado.Item("Identificacion_Nombre") = ""
             Inicializar_Fact_Encabezado.Item("Identificacion_Direccion") = ""
 
-            If _ParamEmpresa.Param.Formato_Pais = TFormato_Pais.PaisSV Then
+            If _ParamEmpresa.Param.Formato_Pais = TFormatoPais.PaisSV Then
                 ' The prefactura values are used only when its Encabezado table exists and has
                 ' a row. Otherwise the blanks set above remain.
                 If Not IsNothing(_PreFactura.Data.Tables("Encabezado")) AndAlso _PreFactura.Data.Tables("Encabezado").Rows.Count > 0 Then

@@ -226,9 +226,9 @@ Partial Public Class TDespacho
                 Throw New Exception(_MsgError)
             End If
 
-            If _ParamEmpresa.Param.Formato_Pais = FormatoPais.CostaRica_Formato Or _
-               _ParamEmpresa.Param.Formato_Pais = FormatoPais.Panama_Formato Or _
-               _ParamEmpresa.Param.Formato_Pais = FormatoPais.Colombia_Formato Then
+            If _ParamEmpresa.Param.Formato_Pais = TFormatoPais.CostaRica_Formato Or _
+               _ParamEmpresa.Param.Formato_Pais = TFormatoPais.Panama_Formato Or _
+               _ParamEmpresa.Param.Formato_Pais = TFormatoPais.Colombia_Formato Then
                 If Not _Caja.Actualiza_NumeroTipoConsecutivo(_Subdocumento.Col.TipoConsecutivo) Then
                     Throw New Exception(_Caja.MSG_Error)
                 End If

@@ -67,7 +67,7 @@ Partial Public Class TApartadoEncabezado
         drEncabezado_Fila("Usuario_Id") = drEncabezado("Usuario_Id")
         drEncabezado_Fila("Suc_Destino") = drEncabezado("Suc_Id")
         drEncabezado_Fila("Bodega_Destino") = _RegCaja.Bodega_Apartado
-        drEncabezado_Fila("Mov_Tipo_Ajuste") = TTipoAjuste_Inventario.Ajuste_Despacho_Recibido
+        drEncabezado_Fila("Mov_Tipo_Ajuste") = TTipoAjusteMov.Ajuste_Despacho_Recibido
         drEncabezado_Fila("Mov_Fecha") = drEncabezado("Fecha")
         drEncabezado_Fila("Mov_Fecha_Aplicado") = Now
         drEncabezado_Fila("Mov_Fecha_Anulado") = CDate("1900-01-01")
@@ -160,7 +160,7 @@ Partial Public Class TApartadoEncabezado
         drEncabezado_Fila("Usuario_Id") = pUsuario_id
         drEncabezado_Fila("Suc_Destino") = RegFactura.Suc_Id
         drEncabezado_Fila("Bodega_Destino") = _RegCaja.Bodega_Factura
-        drEncabezado_Fila("Mov_Tipo_Ajuste") = TTipoAjuste_Inventario.Ajuste_Despacho_Recibido
+        drEncabezado_Fila("Mov_Tipo_Ajuste") = TTipoAjusteMov.Ajuste_Despacho_Recibido
         drEncabezado_Fila("Mov_Fecha") = Now
         drEncabezado_Fila("Mov_Fecha_Aplicado") = Now
         drEncabezado_Fila("Mov_Fecha_Anulado") = CDate("1900-01-01")

@@ -303,7 +303,7 @@ Public Class TDevolucionApartado
         ' both in the branch of the original document.
         DR_Encabezado("Bodega_Id") = Me._RegCaja.Bodega_Apartado
         DR_Encabezado("Mov_Id") = 0
-        DR_Encabezado("Tipo_Id") = TTipoMovimiento.Recibo
+        DR_Encabezado("Tipo_Id") = TTipoMovInv.Recibo
         DR_Encabezado("Usuario_Id") = pUsuario_id
 
         DR_Encabezado("Suc_Destino") = RegFactura.Suc_Id

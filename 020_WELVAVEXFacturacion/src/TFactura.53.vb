@@ -206,7 +206,7 @@ Partial Public Class TFactura
         ' from the branch parameters.
         dRow_Encabezado("Suc_Destino") = pParametroSucursal.Regalia_Sucursal_Destino
         dRow_Encabezado("Bodega_Destino") = pParametroSucursal.Regalia_Bodega_Destino
-        dRow_Encabezado("Mov_Tipo_Ajuste") = TTipoAjusteMovimiento.Traslado
+        dRow_Encabezado("Mov_Tipo_Ajuste") = TTipoAjusteMov.Traslado
         dRow_Encabezado("Mov_Fecha") = _Cols.Fecha
         dRow_Encabezado("Mov_Fecha_Aplicado") = _Cols.Fecha
         ' 1900-01-01 fills the dates of events that have not happened. Applied and received take

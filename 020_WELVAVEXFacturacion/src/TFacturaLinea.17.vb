@@ -27,7 +27,7 @@ Partial Public Class TFacturaLinea
         regFacturaDescuento = Nothing
         Try
 
-            Dim oCon As TConexion
+            Dim oCon As Acceso_Generico
             Dim oQry As TQuery
             Dim oJoin As TJoin
 
