@@ -286,7 +286,7 @@ Public Class TParametrosSucursal
             oDel.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             oDel.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Sucursal))
             If Not oDel.Execute Then
-                Throw New Exception(CType(oDel, TSql).MSG_Error)
+                Throw New Exception(oDel.MSG_Error)
             End If
             'Parametros del dashboard
             Save(oData, ps_Hora_Apertura_Sucursal, Format(Me._Param.Hora_Apertura_Sucursal, "yyyy-MM-dd HH:mm:ss"))
@@ -548,7 +548,7 @@ Public Class TParametrosSucursal
         pDelete.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Sucursal))
         pDelete.Where(New TField("Parametro_Nombre"), OperadoresFiltros.Igual, New TValue(pValor))
         If Not pDelete.Execute() Then
-            Throw New Exception(CType(pDelete, TSql).MSG_Error)
+            Throw New Exception(pDelete.MSG_Error)
         End If
     End Sub
 
@@ -633,7 +633,7 @@ Public Class TParametrosSucursal
         pInsert.Into("Parametro_Valor", New TConjuntoString(pValor))
         pInsert.Into("Parametro_Fec_Actualizacion", New TValue(Now))
         If Not pInsert.Execute() Then
-            Throw New Exception(pCampo & " " & CType(pInsert, TSql).MSG_Error)
+            Throw New Exception(pCampo & " " & pInsert.MSG_Error)
         End If
     End Sub
 

@@ -28,7 +28,7 @@ Partial Public Class TArticulo
             qry.From(New TFrom("Articulo", "A", True))
             If qry.Open Then
                 If qry.RowCount > 0 Then
-                    Return (From A In CType(qry, TSql).Data.Rows
+                    Return (From A In qry.Data.Rows
                             Select New TRegArticulo With {
                                 .Articulo_Id = A("Id")
                             }).ToList()
@@ -104,7 +104,7 @@ Partial Public Class TArticulo
                     ' Clear runs before the new table is added, so _Data holds only this
                     ' article's row set. _Cols.Initialize runs after the add.
                     Me.Clear()
-                    Me._Data.Tables.Add(CType(qryDatos, TSql).Data)
+                    Me._Data.Tables.Add(qryDatos.Data)
 
                     Me._MsgError = ""
                     Me._Cols.Initialize()
@@ -117,7 +117,7 @@ Partial Public Class TArticulo
             Else
                 ' Throwing here sends a failed Open through the catch, so it is logged and
                 ' returns False with _MsgError set, the same as any exception.
-                Throw New Exception(CType(qryDatos, TSql).MSG_Error)
+                Throw New Exception(qryDatos.MSG_Error)
             End If
 
         Catch ex As Exception
@@ -150,7 +150,7 @@ Partial Public Class TArticulo
 
             If qry.Open Then
                 If qry.RowCount > 0 Then
-                    Dim list As List(Of TRegArticulo) = (From A In CType(qry, TSql).Data.Rows
+                    Dim list As List(Of TRegArticulo) = (From A In qry.Data.Rows
                                                          Select New TRegArticulo With {
                                                              .Articulo_Id = A("Articulo_Id")
                                                         }).ToList()
@@ -223,7 +223,7 @@ Partial Public Class TArticulo
                 If qryData.RowCount > 0 Then
                     ' CInt, CDbl and CStr throw on a DBNull column. One such row makes the
                     ' catch return Nothing for the whole list.
-                    image = (From datos In CType(qryData, TSql).Data.Rows
+                    image = (From datos In qryData.Data.Rows
                              Select New TRegArticulo With {
                                    .Articulo_Id = CStr(datos("Id")),
                                    .Categoria_Id = CInt(datos("Categoria")),

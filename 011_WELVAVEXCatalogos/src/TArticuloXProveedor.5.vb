@@ -23,7 +23,7 @@ Partial Public Class TArticuloXProveedor
                 If locQry.RowCount > 0 Then
                     For Each locDr As DataRow In locQry.Data.Rows
                         'La Inserta en cada agencia que tenga al proveedor
-                        CType(locManInsert, TModify).Table = "Articulo_x_Proveedor_Agencia"
+                        locManInsert.Table = "Articulo_x_Proveedor_Agencia"
                         locManInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
                         locManInsert.Into("Prov_Id", New TValue(_Cols.Prov_Id))
                         ' Adds one row per branch that Proveedor_Agencia lists for this company
@@ -38,7 +38,7 @@ Partial Public Class TArticuloXProveedor
                         locManInsert.Into("AxPA_Disponible", New TValue(True))
                         locManInsert.Into("AxPA_Factor_Empaque", New TValue(pDrArticulo.Item("Factor")))
                         locManInsert.Into("AxPA_Fec_Actualizacion", New TValue(Now))
-                        If CType(locManInsert, TModify).Execute() Then
+                        If locManInsert.Execute() Then
                             ' The same builder serves every branch, so it is cleared after each
                             ' successful run before the next branch adds its values.
                             locManInsert.Clear()
@@ -66,7 +66,7 @@ Partial Public Class TArticuloXProveedor
     Private Function Asociar_Nuevo_Articulo(pDrArticulo As DataRow) As Boolean
         Try
             Dim locManInsert As New TInsert(_Transaccion.Conexion)
-            CType(locManInsert, TModify).Table = "Articulo_x_Proveedor"
+            locManInsert.Table = "Articulo_x_Proveedor"
             locManInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
             locManInsert.Into("Articulo_Id", New TValue(pDrArticulo.Item("Articulo")))
             locManInsert.Into("Prov_Id", New TValue(_Cols.Prov_Id))
@@ -80,7 +80,7 @@ Partial Public Class TArticuloXProveedor
             locManInsert.Into("Prov_Fec_Actualizacion", New TValue(Now))
 
             ' The central link is written first; if it fails the branches are not touched.
-            If Not CType(locManInsert, TModify).Execute() Then
+            If Not locManInsert.Execute() Then
                 _MsgError = locManInsert.MSG_Error
                 Return False
             End If
@@ -130,7 +130,7 @@ Partial Public Class TArticuloXProveedor
                                         If Not Existe_Descuento_Agencia(locDr("Id"), locDrD("DefDesc_Id"), locPorcentaje) Then
                                             If locDrD("Porcentaje") > 0 Then
                                                 'Inserta el detalle de descuento en cada agencia
-                                                CType(locManInsert, TModify).Table = "Articulo_Prov_Agencia_Descuento"
+                                                locManInsert.Table = "Articulo_Prov_Agencia_Descuento"
                                                 locManInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
                                                 locManInsert.Into("Prov_Id", New TValue(_Cols.Prov_Id))
                                                 locManInsert.Into("Agencia_Id", New TValue(locDr("Id")))
@@ -140,7 +140,7 @@ Partial Public Class TArticuloXProveedor
                                                 locManInsert.Into("Detalle_Fecha_Inicial", New TValue(locDrD("Inicio")))
                                                 locManInsert.Into("Detalle_Fecha_Final", New TValue(locDrD("Fin")))
                                                 locManInsert.Into("Detalle_Fec_Actualizacion", New TValue(Now))
-                                                If CType(locManInsert, TModify).Execute() Then
+                                                If locManInsert.Execute() Then
                                                     locManInsert.Clear()
                                                 Else
                                                     _MsgError = locManInsert.MSG_Error
@@ -156,7 +156,7 @@ Partial Public Class TArticuloXProveedor
                                             '------ El detalle existe en la agencia y se verifica si tengo que actualizarlo ---
                                             If locDrD("Porcentaje") <> locPorcentaje OrElse locDrD("Porcentaje") > 0 Then
                                                 If locDrD("Porcentaje") > 0 Then
-                                                    CType(locManUpdate, TModify).Table = "Articulo_Prov_Agencia_Descuento"
+                                                    locManUpdate.Table = "Articulo_Prov_Agencia_Descuento"
                                                     locManUpdate.SetValue("Detalle_Porcentaje", New TValue(locDrD("Porcentaje")))
                                                     locManUpdate.SetValue("Detalle_Fecha_Inicial", New TValue(locDrD("Inicio")))
                                                     locManUpdate.SetValue("Detalle_Fecha_Final", New TValue(locDrD("Fin")))
@@ -166,7 +166,7 @@ Partial Public Class TArticuloXProveedor
                                                     locManUpdate.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(locDr("Id")))
                                                     locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                                                     locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDrD("DefDesc_Id")))
-                                                    If CType(locManUpdate, TModify).Execute() Then
+                                                    If locManUpdate.Execute() Then
                                                         locManUpdate.Clear()
                                                     Else
                                                         _MsgError = locManUpdate.MSG_Error
@@ -176,13 +176,13 @@ Partial Public Class TArticuloXProveedor
                                                 Else
                                                     ' As in the central save, a percentage of zero or
                                                     ' less removes the existing branch row.
-                                                    CType(locManDelete, TModify).Table = "Articulo_Prov_Agencia_Descuento"
+                                                    locManDelete.Table = "Articulo_Prov_Agencia_Descuento"
                                                     locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                                                     locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
                                                     locManDelete.Where(New TField("Agencia_Id"), OperadoresFiltros.Igual, New TValue(locDr("Id")))
                                                     locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                                                     locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDrD("DefDesc_Id")))
-                                                    If CType(locManDelete, TModify).Execute() Then
+                                                    If locManDelete.Execute() Then
                                                         locManDelete.Clear()
                                                     Else
                                                         _MsgError = locManDelete.MSG_Error
@@ -226,7 +226,7 @@ Partial Public Class TArticuloXProveedor
                         ' With no stored row, only a positive percentage creates one; zero or
                         ' negative does nothing.
                         If locDr("Porcentaje") > 0 Then
-                            CType(locManInsert, TModify).Table = "Articulo_Prov_Descuento"
+                            locManInsert.Table = "Articulo_Prov_Descuento"
                             locManInsert.Into("Emp_Id", New TValue(_Cols.Emp_Id))
                             locManInsert.Into("Prov_Id", New TValue(_Cols.Prov_Id))
                             locManInsert.Into("Articulo_Id", New TValue(_Cols.Articulo_Id))
@@ -235,7 +235,7 @@ Partial Public Class TArticuloXProveedor
                             locManInsert.Into("Detalle_Fecha_Inicial", New TValue(locDr("Inicio")))
                             locManInsert.Into("Detalle_Fecha_Final", New TValue(locDr("Fin")))
                             locManInsert.Into("Detalle_Fec_Actualizacion", New TValue(Now))
-                            If CType(locManInsert, TModify).Execute() Then
+                            If locManInsert.Execute() Then
                                 locManInsert.Clear()
                             Else
                                 _MsgError = locManInsert.MSG_Error
@@ -249,7 +249,7 @@ Partial Public Class TArticuloXProveedor
                         If locDr("Porcentaje") > 0 Then
                             ' An existing row is rewritten whenever the new percentage is above
                             ' zero, without comparing it with the stored one.
-                            CType(locManUpdate, TModify).Table = "Articulo_Prov_Descuento"
+                            locManUpdate.Table = "Articulo_Prov_Descuento"
                             locManUpdate.SetValue("Detalle_Porcentaje", New TValue(locDr("Porcentaje")))
                             locManUpdate.SetValue("Detalle_Fecha_Inicial", New TValue(locDr("Inicio")))
                             locManUpdate.SetValue("Detalle_Fecha_Final", New TValue(locDr("Fin")))
@@ -258,7 +258,7 @@ Partial Public Class TArticuloXProveedor
                             locManUpdate.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
                             locManUpdate.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                             locManUpdate.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDr("DefDesc_Id")))
-                            If CType(locManUpdate, TModify).Execute() Then
+                            If locManUpdate.Execute() Then
                                 locManUpdate.Clear()
                             Else
                                 _MsgError = locManUpdate.MSG_Error
@@ -267,12 +267,12 @@ Partial Public Class TArticuloXProveedor
                         Else
                             ' Zero or a negative percentage on an existing row deletes it, so zero
                             ' means "no discount" rather than a stored 0%.
-                            CType(locManDelete, TModify).Table = "Articulo_Prov_Descuento"
+                            locManDelete.Table = "Articulo_Prov_Descuento"
                             locManDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                             locManDelete.Where(New TField("Prov_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Prov_Id))
                             locManDelete.Where(New TField("Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Articulo_Id))
                             locManDelete.Where(New TField("DefDesc_Id"), OperadoresFiltros.Igual, New TValue(locDr("DefDesc_Id")))
-                            If CType(locManDelete, TModify).Execute() Then
+                            If locManDelete.Execute() Then
                                 locManDelete.Clear()
                             Else
                                 _MsgError = locManDelete.MSG_Error

@@ -236,7 +236,7 @@ Partial Public Class TCXCRecibo
                 If QGuia.Open Then
                     ' The carrier guide is settled only once every client guide on it is LI.
                     ' Otherwise it stays as it is until a later receipt settles the last one.
-                    If DirectCast(QGuia, TSql).Data.Rows.Count <= 0 Then
+                    If QGuia.Data.Rows.Count <= 0 Then
                         '// Si no encontramos ningun estado diferente
                         '// Liquidamos la guia del flete
                         Dim UpdateGuiaTrans As New TUpdate(_Transaccion.Conexion)

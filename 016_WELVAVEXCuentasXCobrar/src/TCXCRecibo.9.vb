@@ -30,8 +30,8 @@ Partial Public Class TCXCRecibo
             Else
                 ' Like every method here, failure returns False with the reason left in _MsgError
                 ' instead of throwing.
-                _MsgError = CType(upd, TSql).MSG_Error
-                Metodos.Save_Msg(Me, CType(upd, TSql).MSG_Error, "actualizarContadorNotaDebito")
+                _MsgError = upd.MSG_Error
+                Metodos.Save_Msg(Me, upd.MSG_Error, "actualizarContadorNotaDebito")
                 Return False
             End If
 
@@ -64,8 +64,8 @@ Partial Public Class TCXCRecibo
             If insCuota.Execute = True Then
                 Return True
             Else
-                Metodos.Save_Msg(Me, CType(insCuota, TSql).MSG_Error, "InsertarCuota")
-                _MsgError = CType(insCuota, TSql).MSG_Error
+                Metodos.Save_Msg(Me, insCuota.MSG_Error, "InsertarCuota")
+                _MsgError = insCuota.MSG_Error
                 Return False
             End If
 
@@ -106,8 +106,8 @@ Partial Public Class TCXCRecibo
             If upd.Execute Then
                 Return True
             Else
-                _MsgError = CType(upd, TSql).MSG_Error
-                Metodos.Save_Msg(Me, CType(upd, TSql).MSG_Error, "modificarCuota")
+                _MsgError = upd.MSG_Error
+                Metodos.Save_Msg(Me, upd.MSG_Error, "modificarCuota")
                 Return False
             End If
 
@@ -168,7 +168,7 @@ Partial Public Class TCXCRecibo
                     ins.Into("id_Empresa", New TValue(_Cols.Empresa))
                     ins.Into("Moneda_DocDetalle", New TValue(row("Moneda")))
 
-                    If CType(ins, TModify).Execute = True Then
+                    If ins.Execute = True Then
 
                         ' The same TInsert is reused for every row, so its Into values must be
                         ' cleared after each insert or they would build up on the next row.
@@ -233,8 +233,8 @@ Partial Public Class TCXCRecibo
                         End If
 
                     Else
-                        Metodos.Save_Msg(Me, CType(ins, TSql).MSG_Error, "insertarDocumentos")
-                        _MsgError = CType(ins, TSql).MSG_Error
+                        Metodos.Save_Msg(Me, ins.MSG_Error, "insertarDocumentos")
+                        _MsgError = ins.MSG_Error
                         Return False
                     End If
                 End If
@@ -268,8 +268,8 @@ Partial Public Class TCXCRecibo
             If updFactura.Execute Then
                 Return True
             Else
-                _MsgError = CType(updFactura, TSql).MSG_Error
-                Metodos.Save_Msg(Me, CType(updFactura, TSql).MSG_Error, "actualizaFactura")
+                _MsgError = updFactura.MSG_Error
+                Metodos.Save_Msg(Me, updFactura.MSG_Error, "actualizaFactura")
                 Return False
             End If
         Catch ex As Exception
@@ -295,8 +295,8 @@ Partial Public Class TCXCRecibo
             If updNota.Execute Then
                 Return True
             Else
-                _MsgError = CType(updNota, TSql).MSG_Error
-                Metodos.Save_Msg(Me, CType(updNota, TSql).MSG_Error, "actualizaNota")
+                _MsgError = updNota.MSG_Error
+                Metodos.Save_Msg(Me, updNota.MSG_Error, "actualizaNota")
                 Return False
             End If
         Catch ex As Exception
@@ -327,8 +327,8 @@ Partial Public Class TCXCRecibo
             If updTramite.Execute Then
                 Return True
             Else
-                _MsgError = CType(updTramite, TSql).MSG_Error
-                Metodos.Save_Msg(Me, CType(updTramite, TSql).MSG_Error, "actualizaTramite")
+                _MsgError = updTramite.MSG_Error
+                Metodos.Save_Msg(Me, updTramite.MSG_Error, "actualizaTramite")
                 Return False
             End If
         Catch ex As Exception
@@ -378,8 +378,8 @@ Partial Public Class TCXCRecibo
                     Return False
                 End If
             Else
-                Metodos.Save_Msg(Me, CType(qry, TSql).MSG_Error, "verificarSaldo")
-                _MsgError = CType(qry, TSql).MSG_Error
+                Metodos.Save_Msg(Me, qry.MSG_Error, "verificarSaldo")
+                _MsgError = qry.MSG_Error
                 Return False
             End If
         Catch ex As Exception

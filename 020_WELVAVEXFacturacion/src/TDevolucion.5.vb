@@ -121,23 +121,23 @@ Partial Public Class TDevolucion
                         ' A folio shorter than 20 characters is taken as not yet electronic, so
                         ' the original sale's header is searched: invoices first, then tickets. A
                         ' null folio reads as an empty string here and is also searched.
-                        If DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_Folio_Electronico").ToString.Length < 20 Then
+                        If Q1.Data.Rows(0).Item("Factura_Folio_Electronico").ToString.Length < 20 Then
                             Dim QElect As New TQuery(_Transaccion.Conexion)
                             QElect.Selected(New TField("A", "Factura_Folio_Electronico"))
                             QElect.Selected(New TField("A", "SubDoc_Tipo_Consecutivo"))
                             QElect.From(New TFrom("Factura_Encabezado", "A", True))
-                            QElect.Where(New TField("A", "Emp_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Emp_Id")))
-                            QElect.Where(New TField("A", "TipoDoc_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("TipoDoc_Factura")))
-                            QElect.Where(New TField("A", "Suc_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Suc_Factura")))
-                            QElect.Where(New TField("A", "Caja_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura")))
-                            QElect.Where(New TField("A", "Factura_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_id")))
+                            QElect.Where(New TField("A", "Emp_Id"), , New TValue(Q1.Data.Rows(0).Item("Emp_Id")))
+                            QElect.Where(New TField("A", "TipoDoc_id"), , New TValue(Q1.Data.Rows(0).Item("TipoDoc_Factura")))
+                            QElect.Where(New TField("A", "Suc_Id"), , New TValue(Q1.Data.Rows(0).Item("Suc_Factura")))
+                            QElect.Where(New TField("A", "Caja_Id"), , New TValue(Q1.Data.Rows(0).Item("Caja_Factura")))
+                            QElect.Where(New TField("A", "Factura_id"), , New TValue(Q1.Data.Rows(0).Item("Factura_id")))
                             If QElect.Open Then
                                 If QElect.RowCount > 0 Then
                                     ' Overwrites the link row in memory only, so the lines below
                                     ' read folio and type from one place whichever table supplied
                                     ' them.
-                                    DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_Folio_Electronico") = DirectCast(QElect, TSql).Data.Rows(0).Item("Factura_Folio_Electronico")
-                                    DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = DirectCast(QElect, TSql).Data.Rows(0).Item("SubDoc_Tipo_Consecutivo")
+                                    Q1.Data.Rows(0).Item("Factura_Folio_Electronico") = QElect.Data.Rows(0).Item("Factura_Folio_Electronico")
+                                    Q1.Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = QElect.Data.Rows(0).Item("SubDoc_Tipo_Consecutivo")
                                 Else
                                     ' Clear drops the invoice table and filters before the same
                                     ' query is rebuilt against the ticket header.
@@ -145,15 +145,15 @@ Partial Public Class TDevolucion
                                     QElect.Selected(New TField("A", "Factura_Folio_Electronico"))
                                     QElect.Selected(New TField("A", "SubDoc_Tipo_Consecutivo"))
                                     QElect.From(New TFrom("Ticket_Encabezado", "A", True))
-                                    QElect.Where(New TField("A", "Emp_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Emp_Id")))
-                                    QElect.Where(New TField("A", "TipoDoc_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("TipoDoc_Factura")))
-                                    QElect.Where(New TField("A", "Suc_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Suc_Factura")))
-                                    QElect.Where(New TField("A", "Caja_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura")))
-                                    QElect.Where(New TField("A", "Factura_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_id")))
+                                    QElect.Where(New TField("A", "Emp_Id"), , New TValue(Q1.Data.Rows(0).Item("Emp_Id")))
+                                    QElect.Where(New TField("A", "TipoDoc_id"), , New TValue(Q1.Data.Rows(0).Item("TipoDoc_Factura")))
+                                    QElect.Where(New TField("A", "Suc_Id"), , New TValue(Q1.Data.Rows(0).Item("Suc_Factura")))
+                                    QElect.Where(New TField("A", "Caja_Id"), , New TValue(Q1.Data.Rows(0).Item("Caja_Factura")))
+                                    QElect.Where(New TField("A", "Factura_id"), , New TValue(Q1.Data.Rows(0).Item("Factura_id")))
                                     If QElect.Open Then
                                         If QElect.RowCount > 0 Then
-                                            DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_Folio_Electronico") = DirectCast(QElect, TSql).Data.Rows(0).Item("Factura_Folio_Electronico")
-                                            DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = DirectCast(QElect, TSql).Data.Rows(0).Item("SubDoc_Tipo_Consecutivo")
+                                            Q1.Data.Rows(0).Item("Factura_Folio_Electronico") = QElect.Data.Rows(0).Item("Factura_Folio_Electronico")
+                                            Q1.Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = QElect.Data.Rows(0).Item("SubDoc_Tipo_Consecutivo")
 
                                         End If
                                     End If
@@ -163,27 +163,27 @@ Partial Public Class TDevolucion
                         End If
                         ' Only TQ, FA and CO get a label. Any other code leaves the label empty,
                         ' and just the folio is printed.
-                        If DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "TQ" Then
+                        If Q1.Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "TQ" Then
                             estadoFacturaElectronica = "Tiquete Electrónico: "
-                        ElseIf DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "FA" Then
+                        ElseIf Q1.Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "FA" Then
                             estadoFacturaElectronica = "Factura Electrónica: "
-                        ElseIf DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "CO" Then
+                        ElseIf Q1.Data.Rows(0).Item("Factura_SubDoc_Tipo_Consecutivo") = "CO" Then
                             estadoFacturaElectronica = "Contingencia: "
                         End If
-                        _RegFactura.Factura_Electronica_Devolucion = estadoFacturaElectronica + DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_Folio_Electronico")
-                        _RegFactura.Caja_Devolucion = DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura")
+                        _RegFactura.Factura_Electronica_Devolucion = estadoFacturaElectronica + Q1.Data.Rows(0).Item("Factura_Folio_Electronico")
+                        _RegFactura.Caja_Devolucion = Q1.Data.Rows(0).Item("Caja_Factura")
                         ' The printed number below pads branch to 3, register to 2 and sale id to
                         ' 7 digits. For example, branch 1, register 2 and sale 345 give
                         ' 001-02-0000345.
-                        _RegFactura.Factura_Devolucion_Numero = DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_Numero")
+                        _RegFactura.Factura_Devolucion_Numero = Q1.Data.Rows(0).Item("Factura_Numero")
                         'Numero de Factura
-                        _RegFactura.Factura_Devolucion = Format(DirectCast(Q1, TSql).Data.Rows(0).Item("Suc_Factura"), "000") + "-" + Format(DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura"), "00") + "-" + Format(DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_id"), "0000000")
+                        _RegFactura.Factura_Devolucion = Format(Q1.Data.Rows(0).Item("Suc_Factura"), "000") + "-" + Format(Q1.Data.Rows(0).Item("Caja_Factura"), "00") + "-" + Format(Q1.Data.Rows(0).Item("Factura_id"), "0000000")
 
                         ' Document type and series on _RegFactura are replaced with the original
                         ' sale's values, so code reading them after a reprint sees the sale, not
                         ' the return.
-                        _RegFactura.TipoDoc_id = DirectCast(Q1, TSql).Data.Rows(0).Item("TipoDoc_Factura")
-                        _RegFactura.Factura_Serie_id = DirectCast(Q1, TSql).Data.Rows(0).Item("Serie_id_Factura")
+                        _RegFactura.TipoDoc_id = Q1.Data.Rows(0).Item("TipoDoc_Factura")
+                        _RegFactura.Factura_Serie_id = Q1.Data.Rows(0).Item("Serie_id_Factura")
 
                         'Buscando Fecha Real Factura
                         Dim QTiquete3 As New TQuery(_Transaccion.Conexion)
@@ -193,17 +193,17 @@ Partial Public Class TDevolucion
                         QTiquete3.Selected(New TField("A", "Factura_Fecha"))
                         QTiquete3.From(New TFrom("Ticket_Encabezado", "A", True))
                         QTiquete3.Where(New TField("A", "Emp_Id"), , New TValue(_RegFactura.Emp_Id))
-                        QTiquete3.Where(New TField("A", "TipoDoc_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("TipoDoc_Factura")))
-                        QTiquete3.Where(New TField("A", "Suc_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Suc_Factura")))
-                        QTiquete3.Where(New TField("A", "Caja_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura")))
-                        QTiquete3.Where(New TField("A", "Factura_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_id")))
+                        QTiquete3.Where(New TField("A", "TipoDoc_id"), , New TValue(Q1.Data.Rows(0).Item("TipoDoc_Factura")))
+                        QTiquete3.Where(New TField("A", "Suc_Id"), , New TValue(Q1.Data.Rows(0).Item("Suc_Factura")))
+                        QTiquete3.Where(New TField("A", "Caja_Id"), , New TValue(Q1.Data.Rows(0).Item("Caja_Factura")))
+                        QTiquete3.Where(New TField("A", "Factura_Id"), , New TValue(Q1.Data.Rows(0).Item("Factura_id")))
                         ' A failed query is turned into an exception, so its message reaches
                         ' _MsgError through the handler below.
                         If QTiquete3.Open = False Then
                             Throw New Exception(QTiquete3.MSG_Error)
                         End If
                         If QTiquete3.RowCount > 0 Then
-                            _RegFactura.Factura_Devolucion_Fecha = DirectCast(QTiquete3, TSql).Data.Rows(0).Item("Factura_Fecha")
+                            _RegFactura.Factura_Devolucion_Fecha = QTiquete3.Data.Rows(0).Item("Factura_Fecha")
 
                             Ok = True
                         Else
@@ -211,15 +211,15 @@ Partial Public Class TDevolucion
                             QTiquete3.Selected(New TField("A", "Factura_Fecha"))
                             QTiquete3.From(New TFrom("Factura_Encabezado", "A", True))
                             QTiquete3.Where(New TField("A", "Emp_Id"), , New TValue(_RegFactura.Emp_Id))
-                            QTiquete3.Where(New TField("A", "TipoDoc_id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("TipoDoc_Factura")))
-                            QTiquete3.Where(New TField("A", "Suc_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Suc_Factura")))
-                            QTiquete3.Where(New TField("A", "Caja_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Caja_Factura")))
-                            QTiquete3.Where(New TField("A", "Factura_Id"), , New TValue(DirectCast(Q1, TSql).Data.Rows(0).Item("Factura_id")))
+                            QTiquete3.Where(New TField("A", "TipoDoc_id"), , New TValue(Q1.Data.Rows(0).Item("TipoDoc_Factura")))
+                            QTiquete3.Where(New TField("A", "Suc_Id"), , New TValue(Q1.Data.Rows(0).Item("Suc_Factura")))
+                            QTiquete3.Where(New TField("A", "Caja_Id"), , New TValue(Q1.Data.Rows(0).Item("Caja_Factura")))
+                            QTiquete3.Where(New TField("A", "Factura_Id"), , New TValue(Q1.Data.Rows(0).Item("Factura_id")))
                             If QTiquete3.Open = False Then
                                 Throw New Exception(QTiquete3.MSG_Error)
                             End If
                             If QTiquete3.RowCount > 0 Then
-                                _RegFactura.Factura_Devolucion_Fecha = DirectCast(QTiquete3, TSql).Data.Rows(0).Item("Factura_Fecha")
+                                _RegFactura.Factura_Devolucion_Fecha = QTiquete3.Data.Rows(0).Item("Factura_Fecha")
 
                                 Ok = True
                             Else
