@@ -27,15 +27,6 @@ Public MustInherit Class Acceso_Generico
     Protected MustOverride Function NuevaConexion() As DbConnection
     Protected MustOverride Function NuevoAdaptador(ByVal pComando As DbCommand) As DbDataAdapter
 
-    ''' <summary>
-    ''' Callers reach the operators through the connection class too, as in
-    ''' Acceso_Generico.eOperadores.Igual (the same as TQuery.eOperadores).
-    ''' </summary>
-    Public Shared ReadOnly Property eOperadores() As OperadoresFiltros
-        Get
-            Return OperadoresFiltros.Igual
-        End Get
-    End Property
     Public ReadOnly Property StringDeConexion() As String
         Get
             Return _StringDeConexion

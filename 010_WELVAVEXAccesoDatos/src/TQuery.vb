@@ -233,11 +233,6 @@ Public MustInherit Class TSql
         Inicialize()
     End Sub
 
-    ReadOnly Property Self() As TSql
-        Get
-            Return Me
-        End Get
-    End Property
     ReadOnly Property SQL() As String
         Get
             Return _Sql
@@ -312,25 +307,6 @@ Public Class TStandarQuery : Inherits TSql
         _MsgError = ""
         Me._Data.Rows.Clear()
     End Sub
-    ''' <summary>
-    ''' Callers reach the operators through the query, as in Query.Operador.Igual or
-    ''' TQuery.eOperadores.Igual.
-    ''' </summary>
-    Public Shared ReadOnly Property Operador() As OperadoresFiltros
-        Get
-            Return OperadoresFiltros.Igual
-        End Get
-    End Property
-    Public Shared ReadOnly Property Operadores() As OperadoresFiltros
-        Get
-            Return OperadoresFiltros.Igual
-        End Get
-    End Property
-    Public Shared ReadOnly Property eOperadores() As OperadoresFiltros
-        Get
-            Return OperadoresFiltros.Igual
-        End Get
-    End Property
     ''' <summary>Gives back the query itself, so calls can be chained.</summary>
     Public Overridable Function From(ByVal Table As TFrom) As Object
         _From.Add(Table)

@@ -89,8 +89,8 @@ Public Class TCXCMoneda
             _Sql.Selected(New TField("A", "Codigo_Interfaz", "Codigo"))
             _Sql.Selected(New TValue(0, "TipoCambio"))
             _Sql.From(New TFrom("Moneda", "A", True))
-            _Sql.Where(New TField("A", "Emp_id"), _Sql.Operador.Igual, New TValue(Param.Empresa))
-            _Sql.Where(New TField("A", "Moneda_Activa"), _Sql.Operador.Igual, New TValue(1))
+            _Sql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(Param.Empresa))
+            _Sql.Where(New TField("A", "Moneda_Activa"), OperadoresFiltros.Igual, New TValue(1))
             If _Sql.Open Then
                 _Eof = (_Sql.RowCount <= 0)
                 Me.Clear()
@@ -121,7 +121,7 @@ Public Class TCXCMoneda
             vSql.Selected(New TField("A", "Tipo_Cambio"))
             vSql.Selected(New TField("A", "Fecha"))
             vSql.From(New TFrom("tipo_cambios", "A", True))
-            vSql.Where(New TField("A", "Moneda"), vSql.Operador.Igual, New TValue(pMoneda))
+            vSql.Where(New TField("A", "Moneda"), OperadoresFiltros.Igual, New TValue(pMoneda))
             ' The loop depends on this ascending order. Without it the result is whichever
             ' qualifying row happens to come last.
             vSql.OrdenBy("A", "Fecha", TipoOrden.Ascendente)
@@ -178,8 +178,8 @@ Public Class TCXCMoneda
             vSql.Selected(New TField("A", "Cambio_Monto", "Tipo_Cambio"))
             vSql.Selected(New TField("A", "Fecha_id", "Fecha"))
             vSql.From(New TFrom("Moneda_cambio", "A", True))
-            vSql.Where(New TField("A", "Emp_id"), vSql.Operador.Igual, New TValue(pEmp_id))
-            vSql.Where(New TField("A", "Moneda_id"), vSql.Operador.Igual, New TValue(pMoneda))
+            vSql.Where(New TField("A", "Emp_id"), OperadoresFiltros.Igual, New TValue(pEmp_id))
+            vSql.Where(New TField("A", "Moneda_id"), OperadoresFiltros.Igual, New TValue(pMoneda))
             vSql.OrdenBy("A", "Fecha_id", TipoOrden.Ascendente)
             If vSql.Open Then
                 If vSql.RowCount > 0 Then
@@ -224,7 +224,7 @@ Public Class TCXCMoneda
             Dim vSql As New TQuery(_Transaccion.Conexion)
             vSql.Selected(New TField("A", "ID"))
             vSql.From(New TFrom("Monedas", "A", True))
-            vSql.Where(New TField("A", "Es_Base"), vSql.Operador.Igual, New TValue(1))
+            vSql.Where(New TField("A", "Es_Base"), OperadoresFiltros.Igual, New TValue(1))
 
             If vSql.Open Then
                 If vSql.RowCount > 0 Then
@@ -258,7 +258,7 @@ Public Class TCXCMoneda
             Dim vSql As New TQuery(_Transaccion.Conexion)
             vSql.Selected(New TField("A", "Moneda_id", "ID"))
             vSql.From(New TFrom("Moneda", "A", True))
-            vSql.Where(New TField("A", "Moneda_Local"), vSql.Operador.Igual, New TValue(1))
+            vSql.Where(New TField("A", "Moneda_Local"), OperadoresFiltros.Igual, New TValue(1))
 
             If vSql.Open Then
                 If vSql.RowCount > 0 Then

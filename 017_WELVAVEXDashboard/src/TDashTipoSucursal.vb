@@ -127,8 +127,8 @@ Public Class TDashTipoSucursal
 
             Sql.From(New TFrom("Tipo_Sucursal", "A", True))
 
-            Sql.Where(New TField("Emp_Id"), Sql.Operadores.Igual, New TValue(_Cols.Emp_Id))
-            Sql.Where(New TField("TipoSucursal_Id"), Sql.Operadores.Igual, New TValue(_Cols.TipoSucursal_Id))
+            Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            Sql.Where(New TField("TipoSucursal_Id"), OperadoresFiltros.Igual, New TValue(_Cols.TipoSucursal_Id))
 
             ' There are three outcomes. When a row is found, _Eof is set False, Clear runs, the
             ' result is added to _Data and _Cols is filled from its first row. When nothing is
