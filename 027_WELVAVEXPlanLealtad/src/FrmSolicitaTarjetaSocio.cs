@@ -20,7 +20,7 @@ namespace WELVAVEX.PlanLealtad
         private TConfiguracion configuracion;
         private int mousex = 0, mousey = 0;
         private bool drag;
-        private const string Valor_Llave_AES = "<VALOR_LLAVE_AES>";
+        private const string Valor_Llave_AES = "AES_KEY_PLACEHOLDER";
         private SocioDetalleModel _socio;
 
         public FrmSolicitaTarjetaSocio()

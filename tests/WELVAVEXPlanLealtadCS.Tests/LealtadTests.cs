@@ -2,6 +2,7 @@ using System;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.Serialization;
 using WELVAVEX.PlanLealtad;
 using Xunit;
 
@@ -96,6 +97,21 @@ namespace WELVAVEX.PlanLealtad.Tests
                 "27|1|1|1|100|5|1|9|PV", "100|2|100|0|0|1|60", "1|200|0", "CAJA\\1", 200m, 5, 0, true, false, "", false);
             Assert.Equal("", vSuma.Mensaje_Error);
             Assert.Equal(20, vSuma.Saldo_Final);
+        }
+
+        [Fact]
+        public void FrmSolicitaTarjetaSocio_CifraLaTarjetaComoLaLeeElServicio()
+        {
+            // The member dialog sends the typed card to the same service as Consulta_Socio, which reads it with TLealtad's key.
+            string vTarjeta = Tarjeta_Nueva();
+            Assert.Equal("", _Lealtad.Activar_Tarjeta(_Api.Url + "/Api/Tarjeta/Activar_Tarjeta", "llave", 27, 1, 1, 0, "T1", "5", 7, 1, vTarjeta, false, "", 10).Msg_Error);
+            Type vTipo = typeof(FrmSolicitaTarjetaSocio);
+            object vDialogo = FormatterServices.GetUninitializedObject(vTipo);
+            GC.SuppressFinalize(vDialogo);
+            string vLlave = (string)vTipo.GetField("Valor_Llave_AES", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            string vCifrada = (string)vTipo.GetMethod("EncriptarAES", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(vDialogo, new object[] { vTarjeta, vLlave });
+            string vRespuesta = new WebClient().UploadString(_Api.Url + "/Api/Tarjeta/Consulta_Tarjeta", "{\"pConexion\":\"llave\",\"pEmp_Id\":\"27\",\"pTarjeta\":\"" + vCifrada + "\"}");
+            Assert.Contains("\"Tarjeta\": \"" + vTarjeta + "\"", vRespuesta);
         }
 
         [Fact]
