@@ -933,7 +933,7 @@ Namespace WELVAVEX.Seguridad
                 Next
                 _Transaccion.Commit()
                 'hereda permisos
-                If Verificar_Herencia_Menu_Opciones_x_Rol(dr("Rol_Id")) = False Then
+                If Verificar_Herencia_Menu_Opciones_x_Rol(pDatos.Rows(0)("Rol_Id")) = False Then
                     ' This runs after Commit, so a failure here leaves the committed changes in
                     ' place and only reports False.
                     _MsgError = "Problemas al heredar los permisos"

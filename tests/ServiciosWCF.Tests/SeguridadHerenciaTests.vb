@@ -198,4 +198,31 @@ Public Class SeguridadHerenciaTests
         Dim opciones = New WCFSeguridad().Seg_Menu_Opciones_List_Con_Permisos_x_Rol(llave, 1, hijo).Tables(0)
         Assert.Equal(1, CInt(opciones.Select("Opcion_Id = 1 AND Menu_Id = 5013").Single()("TienePermiso")))
     End Sub
+
+    <Fact>
+    Public Sub ActualizarMenusDelRol_HeredaAlHijoQueYaTeniaUno()
+        Dim llave = Token()
+        Dim padre = NuevoRol(llave, 1, 2)
+        Dim hijo = NuevoRol(llave, padre, 3)
+        For Each menu In {5014, 5015}
+            Call New WCFSeguridad().Seg_Menu_Delete(llave, 1, menu)
+            Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert(llave, New TRegSegMenu With {.Modulo_Id = 1, .Menu_Id = menu, .Nombre = "Menu " & menu, .Nombre_Corto = "M" & menu, .Url = "", .Url_Busqueda = "", .Imagen = "", .Url_Detalle = ""}))
+        Next
+        Dim permisos As New DataTable
+        permisos.Columns.Add("Modulo_Id", GetType(Integer))
+        permisos.Columns.Add("Menu_Id", GetType(Integer))
+        permisos.Columns.Add("Rol_Id", GetType(Integer))
+        permisos.Rows.Add(1, 5014, hijo)
+        Dim ds As New DataSet
+        ds.Tables.Add(permisos)
+        Assert.Equal("", New WCFSeguridad().Seg_Menu_Insert_Permisos_x_Rol(llave, ds))
+
+        ' The parent gets both menus; the child, which had the first, inherits the second.
+        permisos.Rows.Clear()
+        permisos.Rows.Add(1, 5014, padre)
+        permisos.Rows.Add(1, 5015, padre)
+        Assert.Equal("", New WELVAVEX.ControlBussness.TSeguridad().Seg_Menu_Opciones_Actualizar_Permisos_x_Rol(llave, ds))
+        Dim menus = New WCFSeguridad().Seg_Menu_List_Con_Permisos_x_Rol(llave, 1, 0, hijo).Tables(0)
+        Assert.Equal(1, CInt(menus.Select("Id = 5015").Single()("TienePermiso")))
+    End Sub
 End Class
