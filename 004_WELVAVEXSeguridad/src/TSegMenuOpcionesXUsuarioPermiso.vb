@@ -72,10 +72,11 @@ Public Class TSegMenuOpcionesXUsuarioPermiso
         Try
             Dim update As New TUpdate(_Transaccion.Conexion)
             update.Table = "Seg_Menu_Opciones_x_Usuario_Permiso"
-            update.Where(New TField("Usuario_Autoriza"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Autoriza))
-            update.Where(New TField("Opcion_Fec_Autoriza"), OperadoresFiltros.Igual, New TValue(Now()))
-            update.Where(New TField("Opcion_Estado"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Estado))
-            update.Where(New TField("Opcion_Fec_Actualiza"), OperadoresFiltros.Igual, New TValue(Now()))
+            update.SetValue("Usuario_Autoriza", New TValue(_Cols.Usuario_Autoriza))
+            update.SetValue("Opcion_Fec_Autoriza", New TValue(Now()))
+            update.SetValue("Opcion_Estado", New TValue(_Cols.Opcion_Estado))
+            update.SetValue("Opcion_Fec_Actualiza", New TValue(Now()))
+            update.Where(New TField("Consecutivo"), OperadoresFiltros.Igual, New TValue(_Cols.Consecutivo))
 
 
             If update.Execute Then

@@ -277,4 +277,36 @@ Public Class SeguridadTests
         Dim filas = New WCFSeguridad().Seg_Menu_x_Rol_List(llave, New ParamFilter With {.Modulo = 1, .Menu = 5060, .Rol = rol}).Tables(0)
         Assert.Equal(rol, CInt(filas.Rows.Cast(Of DataRow)().Single()("Rol_Id")))
     End Sub
+
+    ' A pending request (state PE) of user 1 for a document of its own.
+    Private Function NuevaSolicitud(tabla As String) As String
+        Dim documento = Guid.NewGuid.ToString("N")
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        Dim ins As New TInsert(t.Conexion)
+        ins.Table = tabla
+        For Each col In {"Modulo_Id", "Menu_Id", "Opcion_Id", "Usuario_Id"}
+            ins.Into(col, New TValue(1))
+        Next
+        ins.Into("Opcion_Estado", New TValue("PE"))
+        ins.Into("Opcion_Documento_Llave", New TValue(documento))
+        ins.Into("Opcion_Documento_Referencia", New TValue("Ref"))
+        ins.Into("Opcion_Fec_Solicita", New TValue(Now))
+        Assert.True(ins.Execute(), ins.MSG_Error)
+        t.Conexion.Close()
+        Return documento
+    End Function
+
+    <Fact>
+    Public Sub SolicitudDePermiso_SeAutoriza()
+        Dim llave = Token()
+        Dim seguridad As New WELVAVEX.ControlBussness.TSeguridad()
+        Dim documento = NuevaSolicitud("Seg_Menu_Opciones_x_Usuario_Permiso")
+        Dim solicitud = seguridad.Seg_Menu_Opciones_X_Usuario_Permiso_Lista(llave, New ParamFilter).Single(Function(r) r.Opcion_Documento_Llave = documento)
+        solicitud.Opcion_Estado = "AU"
+        solicitud.Usuario_Autoriza = 1
+        Assert.Equal("", seguridad.Seg_Menu_Opciones_X_Usuario_Permiso_Update(llave, solicitud))
+        ' Authorized, it is no longer pending.
+        Assert.DoesNotContain(seguridad.Seg_Menu_Opciones_X_Usuario_Permiso_Lista(llave, New ParamFilter), Function(r) r.Opcion_Documento_Llave = documento)
+    End Sub
+
 End Class
