@@ -72,10 +72,11 @@ Public Class TSegMenuOpcionesXUsuaroTemporal
 
             Dim ySql As New WELVAVEX.AccesoDatos.TUpdate(Me._Transaccion.Conexion)
             ySql.Table = "Seg_Menu_Opciones_x_Usuario_Temporal"
-            ySql.Where(New WELVAVEX.AccesoDatos.TField("Usuario_Autoriza"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario_Autoriza))
-            ySql.Where(New WELVAVEX.AccesoDatos.TField("Opcion_Fec_Autoriza"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Now))
-            ySql.Where(New WELVAVEX.AccesoDatos.TField("Opcion_Estado"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Opcion_Estado))
-            ySql.Where(New WELVAVEX.AccesoDatos.TField("Opcion_Fec_Actualiza"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(Now))
+            ySql.SetValue("Usuario_Autoriza", New WELVAVEX.AccesoDatos.TValue(_Cols.Usuario_Autoriza))
+            ySql.SetValue("Opcion_Fec_Autoriza", New WELVAVEX.AccesoDatos.TValue(Now))
+            ySql.SetValue("Opcion_Estado", New WELVAVEX.AccesoDatos.TValue(_Cols.Opcion_Estado))
+            ySql.SetValue("Opcion_Fec_Actualiza", New WELVAVEX.AccesoDatos.TValue(Now))
+            ySql.Where(New WELVAVEX.AccesoDatos.TField("Consecutivo"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Consecutivo))
             If ySql.Execute Then
                 Return True
             Else

@@ -309,4 +309,16 @@ Public Class SeguridadTests
         Assert.DoesNotContain(seguridad.Seg_Menu_Opciones_X_Usuario_Permiso_Lista(llave, New ParamFilter), Function(r) r.Opcion_Documento_Llave = documento)
     End Sub
 
+    <Fact>
+    Public Sub OpcionTemporal_SeAutoriza()
+        Dim llave = Token()
+        Dim seguridad As New WELVAVEX.ControlBussness.TSeguridad()
+        Dim documento = NuevaSolicitud("Seg_Menu_Opciones_x_Usuario_Temporal")
+        Dim solicitud = seguridad.Seg_Menu_Opciones_X_Usuario_Temporal_Lista(llave, New ParamFilter).Single(Function(r) r.Opcion_Documento_Llave = documento)
+        solicitud.Opcion_Estado = "AU"
+        solicitud.Usuario_Autoriza = 1
+        Assert.Equal("", seguridad.Seg_Menu_Opciones_X_Usuario_Temporal_Update(llave, solicitud))
+        ' Authorized, it is no longer pending.
+        Assert.DoesNotContain(seguridad.Seg_Menu_Opciones_X_Usuario_Temporal_Lista(llave, New ParamFilter), Function(r) r.Opcion_Documento_Llave = documento)
+    End Sub
 End Class
