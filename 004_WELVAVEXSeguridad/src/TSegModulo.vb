@@ -786,7 +786,10 @@ Namespace WELVAVEX.Seguridad
                         '   Realizar la Comparación o puntuación de la Versión
                         Dim pNumLocal As Double = Genere_Numero(pRow("MajorLocal"), pRow("MinorLocal"), pRow("ReleaseLocal"), pRow("BuildLocal"))
                         Dim pNumServer As Double = Genere_Numero(pSer("Mayor"), pSer("Menor"), pSer("Release"), pSer("Build"))
-                        Dim pDif As Double = pNumServer - pNumLocal
+                        ' The packed numbers overlap once a part passes 999 (1.0.1.1500 packs above 1.0.2.0),
+                        ' so the sign comes from the versions themselves.
+                        Dim pDif As Double = Math.Sign(New Version(pSer("Mayor"), pSer("Menor"), pSer("Release"), pSer("Build")).CompareTo( _
+                            New Version(pRow("MajorLocal"), pRow("MinorLocal"), pRow("ReleaseLocal"), pRow("BuildLocal")))) * Math.Max(Math.Abs(pNumServer - pNumLocal), 1)
                         pRow("Priority") = TipoOperacionPrioridad.Ninguna
                         If pDif = 0 Then
                             pRow("Operation") = TipoOperacionFile.sinCambios
@@ -1257,7 +1260,10 @@ Namespace WELVAVEX.Seguridad
                         '   Realizar la Comparación o puntuación de la Versión
                         Dim pNumLocal As Double = Genere_Numero(pRow("MajorLocal"), pRow("MinorLocal"), pRow("ReleaseLocal"), pRow("BuildLocal"))
                         Dim pNumServer As Double = Genere_Numero(pSer("Mayor"), pSer("Menor"), pSer("Release"), pSer("Build"))
-                        Dim pDif As Double = pNumServer - pNumLocal
+                        ' The packed numbers overlap once a part passes 999 (1.0.1.1500 packs above 1.0.2.0),
+                        ' so the sign comes from the versions themselves.
+                        Dim pDif As Double = Math.Sign(New Version(pSer("Mayor"), pSer("Menor"), pSer("Release"), pSer("Build")).CompareTo( _
+                            New Version(pRow("MajorLocal"), pRow("MinorLocal"), pRow("ReleaseLocal"), pRow("BuildLocal")))) * Math.Max(Math.Abs(pNumServer - pNumLocal), 1)
                         pRow("Priority") = TipoOperacionPrioridad.Ninguna
                         If pDif = 0 Then
                             pRow("Operation") = TipoOperacionFile.sinCambios

@@ -159,6 +159,44 @@ Public Class SeguridadTests
         Assert.NotEqual(VersionEstado.ModuloDemoExpirado, New WCFSeguridad().Seg_Control_Version(1, "PC5000", New DataSet).Operacion)
     End Sub
     <Fact>
+    Public Sub ControlVersion_UnBuildSobre999_SeComparaPorLaVersion()
+        ' The client's 1.0.1.1500 is older than the server's 1.0.2.0 (a generated build number).
+        Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
+        For Each tabla In {"Seg_Modulo", "Seg_Modulo_File"}
+            Dim del As New TDelete(t.Conexion)
+            del.Table = tabla
+            del.Where(New TField("Modulo_Id"), OperadoresFiltros.Igual, New TValue(5021))
+            del.Execute()
+            Dim ins As New TInsert(t.Conexion)
+            ins.Table = tabla
+            ins.Into("Modulo_Id", New TValue(5021))
+            ins.Into("Modulo_Nombre", New TValue("App5021.dll"))
+            ins.Into("Modulo_Major", New TValue(1))
+            ins.Into("Modulo_Minor", New TValue(0))
+            ins.Into("Modulo_Release", New TValue(2))
+            ins.Into("Modulo_Build", New TValue(0))
+            ins.Into("Modulo_Versiones_Atras", New TValue(0))
+            If tabla = "Seg_Modulo" Then ins.Into("Modulo_Demo", New TValue(0)) : ins.Into("Modulo_AssemblyName", New TValue("App5021"))
+            Assert.True(ins.Execute(), ins.MSG_Error)
+        Next
+        t.Conexion.Close()
+        Dim archivos As New DataTable("Assembly")
+        For Each columna In {"MajorLocal", "MinorLocal", "ReleaseLocal", "BuildLocal", "MajorServer", "MinorServer",
+                             "ReleaseServer", "BuildServer", "Operation", "Priority"}
+            archivos.Columns.Add(columna, GetType(Integer))
+        Next
+        For Each columna In {"File", "Server_Directory", "URL"}
+            archivos.Columns.Add(columna)
+        Next
+        archivos.Rows.Add(1, 0, 1, 1500, 0, 0, 0, 0, 0, 0, "App5021.dll")
+        Dim ds As New DataSet
+        ds.Tables.Add(archivos)
+        Dim resp = New WCFSeguridad().Seg_Control_Version(5021, "PC5021", ds)
+        Assert.Equal(VersionEstado.ObligatorioActualizarVersion, resp.Operacion)
+        Assert.Equal(CInt(TipoOperacionFile.actualizar), CInt(resp.Datos.Tables(0).Rows(0)("Operation")))
+    End Sub
+
+    <Fact>
     Public Sub CodigoDobleFactor_ApruebaUnaVez()
         ' The code's owner (admin) holds option 1 of menu 5001, not option 2.
         Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
