@@ -158,8 +158,8 @@ Public Class TSegPasswordHistorico
             Sql.Selected(New TField("A", "Historia_Password"))
             Sql.Selected(New TField("A", "Historia_Fecha_Cambio"))
             Sql.From(New TFrom("Seg_Password_Historico", "A", True))
-            Sql.Where(New TField("A", "Historia_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Historia_Id))
-            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
+            ' All the entries of the user in Param.Usuario.
+            Sql.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Usuario))
             If Sql.Open Then
                 ' Returns True even with zero rows. Callers must check Eof to detect an empty
                 ' result. Col is reset rather than loaded from any row.

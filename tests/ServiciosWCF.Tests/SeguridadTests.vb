@@ -197,6 +197,19 @@ Public Class SeguridadTests
     End Sub
 
     <Fact>
+    Public Sub HistoricoDeClaves_SeListaPorUsuario()
+        Dim llave = Token()
+        Dim usuario = UsuarioDelSitio(llave, "Clave6062a")
+        For Each clave In {"Vieja1", "Vieja2"}
+            Dim entrada As New TRegSegPasswordHistorico With {.Usuario_Id = usuario.Usuario_Id, .Password = clave, .Fecha_Cambio = Now}
+            Assert.Equal("", New WCFSeguridad().Seg_Password_Historico_Insert(llave, entrada))
+        Next
+        Dim filas = New WCFSeguridad().Seg_Password_Historico_List(llave, New ParamFilter With {.Usuario = usuario.Usuario_Id}).Tables(0).Rows.Cast(Of DataRow)()
+        Assert.True(filas.Count() >= 2)
+        Assert.All(filas, Sub(f) Assert.Equal(usuario.Usuario_Id, CInt(f("Usuario_Id"))))
+    End Sub
+
+    <Fact>
     Public Sub CodigoDobleFactor_ApruebaUnaVez()
         ' The code's owner (admin) holds option 1 of menu 5001, not option 2.
         Dim t As New TTransaction(New Acceso_MSSQLServer(RegistroMaestro.Cadena, TipoBaseDatos.MSSQL))
