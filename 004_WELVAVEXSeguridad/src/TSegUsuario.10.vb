@@ -61,24 +61,11 @@ Partial Public Class TSegUsuario
             _delUsuario.SetValue("Usuario_Fec_Eliminado", New TValue(Now))
             _delUsuario.SetValue("Usuario_Fec_Actualizacion", New TValue(Now))
             _delUsuario.SetValue("Usuario_Fec_Elimina_Huella", New TValue(Now))
+            ' The fingerprints are cleared in the same update, inside _Transaccion, so a RollBack
+            ' restores them with the rest.
+            _delUsuario.SetValue("Usuario_Huella1_Varbinary", New TField("", "CAST('' AS VARBINARY)"))
+            _delUsuario.SetValue("Usuario_Huella2_Varbinary", New TField("", "CAST('' AS VARBINARY)"))
             _delUsuario.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-
-            Dim gfhuella As Byte() = System.Text.Encoding.ASCII.GetBytes("")
-
-            ' This update runs on its own connection, not inside _Transaccion, so it takes effect
-            ' at once. A later RollBack does not restore the fingerprints, and this update stays
-            ' even if marking the user deleted fails.
-            Using cn As New SqlClient.SqlConnection(_Transaccion.Conexion.StringDeConexion)
-                Dim cmu As New SqlClient.SqlCommand("UPDATE Seg_Usuario Set  Usuario_Huella1_Varbinary=@Huella1 , Usuario_Huella2_Varbinary=@Huella2 " & _
-                                                    "WHERE Usuario_Id =@Usuario_Id", cn)
-                cmu.Parameters.Add("@Huella1", SqlDbType.VarBinary).Value = gfhuella
-                cmu.Parameters.Add("@Huella2", SqlDbType.VarBinary).Value = gfhuella
-                ' The parameter is SmallInt, so Usuario_Id must lie in -32768..32767. A larger
-                ' value passes Convert.ToInt32 but fails when the command runs.
-                cmu.Parameters.Add("@Usuario_Id", SqlDbType.SmallInt).Value = Convert.ToInt32(_Cols.Usuario_Id)
-                cmu.Connection.Open()
-                cmu.ExecuteNonQuery()
-            End Using
 
             If _delUsuario.Execute() = False Then
                 _MsgError = _delUsuario.MSG_Error
