@@ -22,9 +22,11 @@ Public Class WCFComunicacion
         Dim vFic As FileStream = Nothing
 
         Try
-            Dim vBase As String = Path.GetFullPath(VirtualPath + "\")
-            Dim vDestino As String = Path.GetFullPath(VirtualPath + "\" + Name)
-            If vDestino.Length <= vBase.Length OrElse Not vDestino.StartsWith(vBase, StringComparison.OrdinalIgnoreCase) Then
+            ' The folder is taken from the site's root and must stay inside it, as the file inside the folder.
+            Dim vSitio As String = Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory + "\")
+            Dim vBase As String = Path.GetFullPath(Path.Combine(vSitio, VirtualPath) + "\")
+            Dim vDestino As String = Path.GetFullPath(vBase + Name)
+            If Not vBase.StartsWith(vSitio, StringComparison.OrdinalIgnoreCase) OrElse vDestino.Length <= vBase.Length OrElse Not vDestino.StartsWith(vBase, StringComparison.OrdinalIgnoreCase) Then
                 Return False
             End If
             vFic = File.Open(vDestino, FileMode.Create, FileAccess.Write)

@@ -163,14 +163,20 @@ Public Class SincronizacionTests
 
     <Fact>
     Public Sub Archivo_SeGuardaEnLaCarpeta_YNoFueraDeElla()
-        Dim vCarpeta = Path.Combine(Path.GetTempPath(), "subida015-" & Guid.NewGuid().ToString("N"))
+        ' A folder of the site, named from its root.
+        Dim vNombre = "subida015-" & Guid.NewGuid().ToString("N")
+        Dim vCarpeta = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, vNombre)
         Directory.CreateDirectory(vCarpeta)
-        Assert.True(New WCFComunicacion().UploadFile(vCarpeta, "ventas.txt", New Byte() {104, 111, 108, 97}))
+        Assert.True(New WCFComunicacion().UploadFile(vNombre, "ventas.txt", New Byte() {104, 111, 108, 97}))
         Assert.Equal("hola", File.ReadAllText(Path.Combine(vCarpeta, "ventas.txt")))
 
-        ' A name that climbs out of the folder is refused.
-        Assert.False(New WCFComunicacion().UploadFile(vCarpeta, "../fuera015.txt", New Byte() {1}))
-        Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), "fuera015.txt")))
+        ' A name that climbs out of the folder is refused, and so is a folder outside the site.
+        Assert.False(New WCFComunicacion().UploadFile(vNombre, "../fuera015.txt", New Byte() {1}))
+        Assert.False(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "fuera015.txt")))
+        Dim vFuera = Path.Combine(Path.GetTempPath(), vNombre)
+        Directory.CreateDirectory(vFuera)
+        Assert.False(New WCFComunicacion().UploadFile(vFuera, "ventas.txt", New Byte() {1}))
+        Assert.False(File.Exists(Path.Combine(vFuera, "ventas.txt")))
     End Sub
 
     <Fact>
