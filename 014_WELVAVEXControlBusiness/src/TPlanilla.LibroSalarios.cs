@@ -280,7 +280,8 @@ namespace WELVAVEX.ControlBusiness
             WELVAVEX.Planillas.TEmpleado _Empleado = new WELVAVEX.Planillas.TEmpleado(this._Transaccion.Conexion);
             WELVAVEX.AccesoTablas.TRegSegUsuario _RegSegUsuario = new TRegSegUsuario();
             bool claveverificada = false;
-            if(pEmail == "AdminMarcas" && pPassword == "<ADMIN_PASSWORD>")
+            // The fixed account opens only where the host's config gives its password (appSettings ClaveAdminMarcas).
+            if(pEmail == "AdminMarcas" && !string.IsNullOrEmpty(pPassword) && pPassword == System.Configuration.ConfigurationManager.AppSettings["ClaveAdminMarcas"])
             {
                 _Empleado.cols.Empresa = 1;
                 _Empleado.cols.Empleado = -1;

@@ -119,6 +119,14 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void LoginEmpleado_ConLaCuentaFijaSinAjuste_NoAbreSesion()
+        {
+            TRegEmpleado vSesion = new TPlanilla().Login_ConsultaEmpleadoConexion("AdminMarcas", "<ADMIN_PASSWORD>", "");
+            Assert.Equal("", vSesion.Llave);
+            Assert.NotEqual("Administrador", vSesion.Nombre);
+        }
+
+        [Fact]
         public void Oficinas_PlazasDisponibles_DescuentaLosEmpleadosActivos()
         {
             Estructura(Empresa + 4, Area + 4);
