@@ -861,7 +861,7 @@ Public Class TSincronizacion
     Public Sub Sincronizar_ServerToChatBot_Data(ByVal pConexion As String, ByVal pTabla As String, ByVal pEmp_Id As Integer, ByVal pSucursales_Id As String, ByVal pFecha As DateTime)
         Try
             'Sincroniza Empleados de cada tienda pSucursales_Id = ( 450, 451, 452, 453, 454 )
-            Dim lSinc As New Catalogos.TSincronizacionTablas(_Transaccion.Conexion, New TTransaction(GalvoVel.LD_ChatBot).Conexion)
+            Dim lSinc As New Catalogos.TSincronizacionTablas(_Transaccion.Conexion, New TTransaction(GalvoVel.LD_ChatBot.ToString).Conexion)
             lSinc.Sincronizar_ServerToLocal(pTabla, pEmp_Id, pSucursales_Id, pFecha)
         Catch ex As Exception
         Finally

@@ -6,7 +6,7 @@ Imports ServiciosWCF
 
 ''' <summary>
 ''' The synchronisation, communication and error services reach the façade's SincronizaAdmin,
-''' Punto_Venta, Comunicacion, ERP, INVENTARIOS and Otros systems: this fixture adds their registry keys
+''' Punto_Venta, Comunicacion, ERP, INVENTARIOS, Otros and LD_ChatBot systems: this fixture adds their registry keys
 ''' beside Maestro's, as the site's start.sh writes them.
 ''' </summary>
 Public Class RegistroSincronizacion
@@ -14,7 +14,7 @@ Public Class RegistroSincronizacion
 
     Public Sub New()
         Dim carpeta = Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")
-        For Each vSistema In {"sincronizaadmin", "punto_venta", "comunicacion", "erp", "inventarios", "otros"}
+        For Each vSistema In {"sincronizaadmin", "punto_venta", "comunicacion", "erp", "inventarios", "otros", "ld_chatbot"}
             Dim llave = Path.Combine(carpeta, "LocalMachine", "software", "cyvodor", "config", vSistema)
             Directory.CreateDirectory(llave)
             File.WriteAllText(Path.Combine(llave, "values.xml"),
@@ -139,6 +139,16 @@ Public Class SincronizacionTests
 
         ' The initial load of a register takes everything again, whatever it recorded.
         Assert.Equal(2, vServicio.SincronizacionInicial_ServerToLocal_Data(llave, "Moneda", 15003, 1, 1, 0, 1, "A.*").Tables("Moneda").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ChatBot_SeSincroniza()
+        Escalar("Delete From Chat_Sincroniza_Tablas Where Tabla_Origen_Nombre = 'CHAT15007'")
+        Escalar("Insert Into Chat_Sincroniza_Tablas (Tabla_Origen_Nombre, Tabla_Orden, Error_Mensaje) Values ('CHAT15007', 1, 'pendiente')")
+        ' A sync of the table first clears its message on the server.
+        Dim vServicio As New WCFSincServertoLocal
+        vServicio.Sincronizar_ServerToChatBot_Data(Token(), "CHAT15007", 15007, "1", Date.Now)
+        Assert.NotEqual("pendiente", CStr(Escalar("Select Error_Mensaje From Chat_Sincroniza_Tablas Where Tabla_Origen_Nombre = 'CHAT15007'")))
     End Sub
 
     <Fact>
