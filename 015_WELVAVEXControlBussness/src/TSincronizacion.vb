@@ -708,14 +708,14 @@ Public Class TSincronizacion
         Dim lDS As DataSet = Nothing
 
         Try
-            ' Both branches are identical and neither calls ValidarConexion, so pConexion does
-            ' not change what runs.
+            ' "INICIAL" in any case skips ValidarConexion, as in Sinc_ServerToLocal_Tablas; apart
+            ' from that, both branches are the same.
             If pConexion.ToUpper = "INICIAL" Then
                 Dim lSincBD As New Facturacion.TSincronizacion(_Transaccion.Conexion)
                 If lSincBD.Sinc_ServerToLocal_Tablas_Prioridad(pPrioridad) = True Then
                     lDS = lSincBD.Data
                 End If
-            Else
+            ElseIf ValidarConexion(pConexion) = True Then
                 Dim lSincBD As New Facturacion.TSincronizacion(_Transaccion.Conexion)
                 If lSincBD.Sinc_ServerToLocal_Tablas_Prioridad(pPrioridad) = True Then
                     lDS = lSincBD.Data
@@ -855,14 +855,16 @@ Public Class TSincronizacion
     End Function
 
     ''' <summary>
-    ''' Every failure, including building the ChatBot connection, is swallowed by the empty
-    ''' Catch, so the caller gets no signal.
+    ''' An invalid connection and every failure, including building the ChatBot connection,
+    ''' end silently (the empty Catch), so the caller gets no signal.
     ''' </summary>
     Public Sub Sincronizar_ServerToChatBot_Data(ByVal pConexion As String, ByVal pTabla As String, ByVal pEmp_Id As Integer, ByVal pSucursales_Id As String, ByVal pFecha As DateTime)
         Try
-            'Sincroniza Empleados de cada tienda pSucursales_Id = ( 450, 451, 452, 453, 454 )
-            Dim lSinc As New Catalogos.TSincronizacionTablas(_Transaccion.Conexion, New TTransaction(GalvoVel.LD_ChatBot.ToString).Conexion)
-            lSinc.Sincronizar_ServerToLocal(pTabla, pEmp_Id, pSucursales_Id, pFecha)
+            If ValidarConexion(pConexion) = True Then
+                'Sincroniza Empleados de cada tienda pSucursales_Id = ( 450, 451, 452, 453, 454 )
+                Dim lSinc As New Catalogos.TSincronizacionTablas(_Transaccion.Conexion, New TTransaction(GalvoVel.LD_ChatBot.ToString).Conexion)
+                lSinc.Sincronizar_ServerToLocal(pTabla, pEmp_Id, pSucursales_Id, pFecha)
+            End If
         Catch ex As Exception
         Finally
             _Transaccion.Conexion.Close()

@@ -126,6 +126,7 @@ Public Class SincronizacionTests
         Dim vLista = vServicio.Sinc_ServerToLocal_Tablas(llave, 15003, 1, 1).Tables(0).Select("Tabla_Nombre = 'Moneda'")
         Assert.True(IsDBNull(Assert.Single(vLista)("Tabla_Fec_Sincroniza")))
         Assert.Single(vServicio.Sinc_ServerToLocal_Tablas_Prioridad(llave, "A").Tables(0).Select("Tabla_Nombre = 'Moneda'"))
+        Assert.Null(vServicio.Sinc_ServerToLocal_Tablas_Prioridad("no-es-una-llave", "A"))
 
         ' First sync: both currencies of the company; asked for the quantity, only their count.
         Assert.Equal(2, vServicio.Sincronizacion_ServerToLocal_Data(llave, "Moneda", 15003, 1, 1, 0, 1, "A.*", False).Tables("Moneda").Rows.Count)
@@ -142,11 +143,13 @@ Public Class SincronizacionTests
     End Sub
 
     <Fact>
-    Public Sub ChatBot_SeSincroniza()
+    Public Sub ChatBot_SeSincroniza_SoloConLlave()
         Escalar("Delete From Chat_Sincroniza_Tablas Where Tabla_Origen_Nombre = 'CHAT15007'")
         Escalar("Insert Into Chat_Sincroniza_Tablas (Tabla_Origen_Nombre, Tabla_Orden, Error_Mensaje) Values ('CHAT15007', 1, 'pendiente')")
         ' A sync of the table first clears its message on the server.
         Dim vServicio As New WCFSincServertoLocal
+        vServicio.Sincronizar_ServerToChatBot_Data("no-es-una-llave", "CHAT15007", 15007, "1", Date.Now)
+        Assert.Equal("pendiente", CStr(Escalar("Select Error_Mensaje From Chat_Sincroniza_Tablas Where Tabla_Origen_Nombre = 'CHAT15007'")))
         vServicio.Sincronizar_ServerToChatBot_Data(Token(), "CHAT15007", 15007, "1", Date.Now)
         Assert.NotEqual("pendiente", CStr(Escalar("Select Error_Mensaje From Chat_Sincroniza_Tablas Where Tabla_Origen_Nombre = 'CHAT15007'")))
     End Sub
