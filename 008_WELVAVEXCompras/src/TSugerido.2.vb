@@ -54,9 +54,9 @@ Partial Public Class TSugerido
             Dim cantidadRegistros As New TCount(New TAsterisco)
 
 
-            ' Inner join, so orders with no matching receipt header in Boleta_Local_Encabezado are
-            ' left out of the list.
-            Dim joinCedi As New TJoin(TTipoJoin.Inner, "Boleta_Local_Encabezado", "D", True)
+            ' Left join, so orders with no matching receipt header in Boleta_Local_Encabezado are
+            ' listed as NoExisteEntrada.
+            Dim joinCedi As New TJoin(TTipoJoin.Left, "Boleta_Local_Encabezado", "D", True)
             joinCedi.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
             joinCedi.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
             joinCedi.Where(New TField("D", "Bodega_id"), OperadoresFiltros.Igual, New TField("A", "Bodega_id"))
@@ -64,7 +64,7 @@ Partial Public Class TSugerido
             joinCedi.Where(New TField("D", "Orden_id"), OperadoresFiltros.Igual, New TField("A", "Orden_id"))
             joinCedi.Where(New TField("D", "Prov_id"), OperadoresFiltros.Igual, New TField("A", "Prov_id"))
 
-            ' Also inner, so only orders that already have monitor rows appear. The order's Suc_Id
+            ' Inner, so only orders that already have monitor rows appear. The order's Suc_Id
             ' is matched as the CEDI of the distribution.
             Dim joinMonitorDist As New TJoin(TTipoJoin.Inner, "Sugerido_Monitor_Distribucion", "E", True)
             joinMonitorDist.Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))

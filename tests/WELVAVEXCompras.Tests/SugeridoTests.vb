@@ -181,4 +181,18 @@ Public Class SugeridoTests
         Assert.Equal("EN", Escalar("Select Sugerido_Estado From Sugerido_Encabezado Where Emp_ID = @p0 And Sugerido_ID = 1", vEmpresa))
         Assert.Equal("AP", Escalar("Select Sugerido_Estado From Sugerido_Encabezado Where Emp_ID = @p0 And Sugerido_ID = 2", vEmpresa))
     End Sub
+
+    <Fact>
+    Public Sub ListarSugeridosXEstado_Monitoreo_PendienteSinEntrada_SeListaComoNoExisteEntrada()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Orden_Local_Encabezado (Emp_Id, Suc_Id, Orden_Id, Bodega_Id, Prov_Id, Orden_Estado, Prov_distribuye) Values (@p0, 1, 1, 1, 10, 'AP', 1)", vEmpresa)
+        Escalar("Insert Into Sugerido_Monitor_Distribucion (Emp_Id, CEDI_Id, Bodega_Id, Orden_Id, Suc_Id, Sugerido_Id, Estado) Values (@p0, 1, 1, 1, 2, 1, 'DI')", vEmpresa)
+
+        Dim vSug As New TSugerido(Conexion())
+        Assert.True(vSug.ListarSugeridosXEstado_Monitoreo(New ParamFilter With {.Empresa = vEmpresa, .Sucursal = 1, .Estado = "PEN"}), vSug.MSG_Error)
+        Dim vFilas = vSug.Data.Tables(0).Rows
+        Assert.Equal(1, vFilas.Count)
+        Assert.Equal(CInt(TSugerido.TEstadoSugerido.NoExisteEntrada), CInt(vFilas(0)("Estado")))
+        Assert.Equal(-1, CInt(vFilas(0)("Boleta_id")))
+    End Sub
 End Class
