@@ -38,10 +38,16 @@ Partial Public Class TSugerido
             With LQuery
                 .Selected(New TField("A", "DefDesc_Id", "Id"))
                 .Selected(New TField("A", "Detalle_Porcentaje", "Porcentaje"))
+                ' The amount of each discount is the supplier's cost * porcentaje / 100.
+                .Selected(New TExpOperation(New TField("B", "Prov_Costo"), OperacionExp.Mult, New TExpOperation(New TField("A", "Detalle_Porcentaje"), OperacionExp.Div, New TValue(100)), "Monto"))
                 .From(New TFrom("Articulo_Prov_Descuento", "A", True))
+                .From(New TFrom("Articulo_x_Proveedor", "B", True))
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmp_Id))
                 .Where(New TField("A", "Prov_Id"), OperadoresFiltros.Igual, New TValue(pProv_Id))
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.Igual, New TValue(pArticulo_Id))
+                .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                .Where(New TField("B", "Prov_Id"), OperadoresFiltros.Igual, New TField("A", "Prov_Id"))
+                .Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
                 If Not .Open() Then
                     Throw New Exception(.MSG_Error)
                 End If
@@ -62,7 +68,7 @@ Partial Public Class TSugerido
                         .Into("Articulo_Id", New TValue(pArticulo_Id))
                         .Into("DefDesc_Id", New TValue(Dts("Id")))
                         .Into("Detalle_Desc_Porc", New TValue(Dts("Porcentaje")))
-                        .Into("Detalle_Desc_Monto", New TValue(Dts("Porcentaje")))
+                        .Into("Detalle_Desc_Monto", New TValue(Dts("Monto")))
                         If Not .Execute() Then
                             Throw New Exception(.MSG_Error)
                         End If

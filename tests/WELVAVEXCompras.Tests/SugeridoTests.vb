@@ -195,4 +195,20 @@ Public Class SugeridoTests
         Assert.Equal(CInt(TSugerido.TEstadoSugerido.NoExisteEntrada), CInt(vFilas(0)("Estado")))
         Assert.Equal(-1, CInt(vFilas(0)("Boleta_id")))
     End Sub
+
+    <Fact>
+    Public Sub Actualizar_Descuento_Articulo_Sugerido_GuardaElMontoDelDescuentoSobreElCosto()
+        Dim vEmpresa = Empresa_Nueva()
+        Encabezado(vEmpresa, 1, "CA")
+        Linea(vEmpresa, 1, 1, 1, "D1", 10)
+        Escalar("Insert Into Articulo_x_Proveedor (Emp_Id, Articulo_Id, Prov_Id, Prov_costo) Values (@p0, 'D1', 10, 200)", vEmpresa)
+        Escalar("Insert Into Articulo_Prov_Descuento (Emp_Id, Prov_Id, Articulo_Id, DefDesc_Id, Detalle_Porcentaje) Values (@p0, 10, 'D1', 1, 5), (@p0, 10, 'D1', 2, 3)", vEmpresa)
+
+        Dim vSug As New TSugerido(Conexion())
+        Assert.True(vSug.Actualizar_Descuento_Articulo_Sugerido(vEmpresa, 1, 10, "D1"), vSug.MSG_Error)
+        Assert.Equal(8.0, CDbl(Columna("Descuento", vEmpresa, 1, 1)))
+        ' The amount of each discount is cost * % / 100: 200 at 5% and 3% gives 10 and 6.
+        Assert.Equal(10.0, CDbl(Escalar("Select Detalle_Desc_Monto From Sugerido_Descuento Where Emp_Id = @p0 And DefDesc_Id = 1", vEmpresa)))
+        Assert.Equal(6.0, CDbl(Escalar("Select Detalle_Desc_Monto From Sugerido_Descuento Where Emp_Id = @p0 And DefDesc_Id = 2", vEmpresa)))
+    End Sub
 End Class
