@@ -246,6 +246,16 @@ Public Class TParametrosCadena
             Save(w_Insert, ps_Fecha_Aprobacion_Comprobante_FE, Format(_Param.Fecha_Aprobacion_Comprobante_FE, "yyyy-MM-dd HH:mm:ss"))
             Save(w_Insert, ps_Direccion_Completa, Devuelve_Direccion_Completa())
 
+            Save(w_Insert, ps_MailDomain, _Param.MailDomain)
+            Save(w_Insert, ps_MailPassword, _Param.MailPassword)
+            Save(w_Insert, ps_MailPort, _Param.MailPort)
+            Save(w_Insert, ps_MailRequiereSSL, _Param.MailRequiereSSL)
+            Save(w_Insert, ps_MailServerAddress, _Param.MailServerAddress)
+            Save(w_Insert, ps_MailUsername, _Param.MailUsername)
+            Save(w_Insert, ps_SMSsid, _Param.SMSsid)
+            Save(w_Insert, ps_SMSToken, _Param.SMSToken)
+            Save(w_Insert, ps_SMSFrom, _Param.SMSFrom)
+
             'Valores Funciones tipo behavior
             Save(w_Insert, ps_Url_Servicio_PlanLealtad, _Param.Url_Servicio_PlanLealtad)
             Save(w_Insert, ps_Url_Servicio_eCommerce, _Param.Url_Servicio_eCommerce)

@@ -243,6 +243,19 @@ Public Class CatalogoMasTests
         Assert.Equal("", New WCFCatalogo().ParametroSucursal_Save(llave, parametros))
         Assert.Equal(#1/1/2024 7:30:00 AM#, New WCFCatalogo().ParametroSucursal_List(llave, Emp, 1).Hora_Apertura_Sucursal)
     End Sub
+    ' Chain parameters saved after the dashboard stored the mail settings keep those settings.
+    <Fact>
+    Public Sub ParametrosDeCadena_GuardarConservaElCorreoDelTablero()
+        Dim llave = Token()
+        Dim parametros As New TRegParamCadena With {.Empresa = Emp, .Cadena = 1, .Fecha_Aprobacion_Comprobante_FE = #1/1/2024#}
+        For Each texto In GetType(TRegParamCadena).GetProperties().Where(Function(p) p.PropertyType Is GetType(String) AndAlso p.CanWrite AndAlso p.GetValue(parametros) Is Nothing)
+            texto.SetValue(parametros, "")
+        Next
+        parametros.MailServerAddress = "smtp7015"
+        Assert.Equal("", New WELVAVEX.ControlBussness.TCatalogo().Parametro_Cadena_GuardarDashboardEstado(llave, parametros))
+        Assert.Equal("", New WELVAVEX.ControlBussness.TCatalogo().Parametro_Cadena_Save(llave, parametros))
+        Assert.Equal("smtp7015", Filas("Parametro_Cadena", "Emp_Id", Emp, "Cadena_Id", 1, "Parametro_Nombre", "MailServerAddress").Rows(0)("Parametro_Valor"))
+    End Sub
     ' Authorizer log: the delete takes every entry of the company's authorizer.
     <Fact>
     Public Sub BitacoraDeAutorizador_SeBorraPorAutorizador()
