@@ -128,6 +128,23 @@ Public Class SugeridoDetalleTests
         Assert.Equal(10.0, CDbl(Escalar("Select Detalle_Desc_Monto From Sugerido_Descuento Where Emp_Id = @p0 And Prov_Id = 20 And DefDesc_Id = 1", vEmpresa)))
         Assert.Equal(6.0, CDbl(Escalar("Select Detalle_Desc_Monto From Sugerido_Descuento Where Emp_Id = @p0 And Prov_Id = 20 And DefDesc_Id = 2", vEmpresa)))
     End Sub
+
+    <Fact>
+    Public Sub Insert_GuardaElMinimoYElMaximo_YListKeyLosLeeSinTocarLaExistencia()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vDetalle As New TSugeridoDetalle(Conexion())
+        vDetalle.Col.Initialize()
+        vDetalle.Col.Emp_ID = vEmpresa : vDetalle.Col.Sugerido_ID = 1 : vDetalle.Col.Linea_ID = 1 : vDetalle.Col.Articulo_ID = "D1"
+        vDetalle.Col.Existencia = 7 : vDetalle.Col.Minimo = 3 : vDetalle.Col.Maximo = 20
+        Assert.True(vDetalle.Insert(), vDetalle.MSG_Error)
+        Assert.Equal(3.0, CDbl(Columna("Minimo_Existencia", vEmpresa, 1, 1)))
+        Assert.Equal(20.0, CDbl(Columna("Maximo_Existencia", vEmpresa, 1, 1)))
+
+        Dim vLeido As New TSugeridoDetalle(Conexion())
+        vLeido.Col.Emp_ID = vEmpresa : vLeido.Col.Sugerido_ID = 1 : vLeido.Col.Linea_ID = 1
+        Assert.True(vLeido.ListKey(), vLeido.MSG_Error)
+        Assert.Equal({7.0, 3.0, 20.0}, {vLeido.Col.Existencia, vLeido.Col.Minimo, vLeido.Col.Maximo})
+    End Sub
 End Class
 
 Public Class SugeridoTests
