@@ -195,18 +195,16 @@ namespace WELVAVEX.ControlBusiness
                 if (ValidarConexion(pConexion))
                 {
                     _Empleado = new TEmpleado(_Transaccion.Conexion);
-                    // The connection is closed before ConsultarBono14 runs and the transaction
-                    // begun above is neither committed nor rolled back on the success path; the
-                    // amount is returned as text, so callers tell it apart from an error message
-                    // only by its content.
-                    _Transaccion.Conexion.Close();
+                    // The lookup runs inside the transaction begun above; closing the connection
+                    // afterwards ends that read-only transaction. The amount is returned as text,
+                    // so callers tell it apart from an error message only by its content.
                     decimal MontoBono = _Empleado.ConsultarBono14(Empresa, Empleado, pAnoIni, pAnoFin);
+                    _Transaccion.Conexion.Close();
                     return MontoBono.ToString();
                 }
                 else
                 {
-                    // The invalid-connection branch returns without rolling back the transaction
-                    // begun above.
+                    _Transaccion.RollBack();
                     return "Conexión inválida";
                 }
                

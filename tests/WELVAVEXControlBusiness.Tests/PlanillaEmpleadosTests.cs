@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Linq;
+using WELVAVEX.AccesoDatos;
 using WELVAVEX.AccesoTablas;
 using Xunit;
 
@@ -204,6 +205,20 @@ namespace WELVAVEX.ControlBusiness.Tests
             // 350000 over 350 days, for 7 days.
             Assert.Equal(7000m, vPlanilla.ObtenerPromedio50Semanas(_Llave, vEmpresa, 1, 7, new DateTime(2024, 6, 30), false, 0, 1).MontoPromedio50Sem);
             Assert.Equal(700000m, vPlanilla.Empleado_Consultar_Salario(_Llave, vEmpresa, 1, "SB"));
+        }
+
+        [Fact]
+        public void ConsultarBono14_SumaLosIngresosDeJulioAJunio_YCierraLaConexion()
+        {
+            int vEmpresa = Empresa + 9;
+            Escalar("Delete From PL_LibroSalarios Where Empresa = @p0", vEmpresa);
+            Empleado(vEmpresa, 1, "A", 1);
+            Escalar("Insert Into PL_LibroSalarios (Empresa, Empleado, Ano, Mes, Ingresos) Values (@p0, 1, 2023, 6, 100), (@p0, 1, 2023, 7, 1000), (@p0, 1, 2024, 6, 2000), (@p0, 1, 2024, 7, 5000)", vEmpresa);
+            Acceso_MSSQLServer vAcceso = new Acceso_MSSQLServer(Registro.Cadena, TipoBaseDatos.MSSQL);
+
+            Assert.Equal(3000m, decimal.Parse(new TPlanilla(vAcceso).Empleados_ConsultarBono14(_Llave, vEmpresa, 1, 2023, 2024)));
+            // The lookup ran on the façade's transaction, which the close then ended.
+            Assert.False(vAcceso.Open);
         }
     }
 }
