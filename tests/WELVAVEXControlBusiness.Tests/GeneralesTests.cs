@@ -77,6 +77,22 @@ namespace WELVAVEX.ControlBusiness.Tests
         }
 
         [Fact]
+        public void Generar_Reporte_ArmaElReporteDelTipoPedido()
+        {
+            int vEmpresa = Empresa + 2;
+            foreach (string vTabla in new[] { "Factura_Detalle_Pendiente_Entrega", "Articulo", "Sucursal" })
+                Escalar("Delete From " + vTabla + " Where Emp_Id = @p0", vEmpresa);
+            Escalar("Insert Into Sucursal (Emp_Id, Suc_Id, Suc_Nombre) Values (@p0, 1, 'Centro')", vEmpresa);
+            Escalar("Insert Into Articulo (Emp_Id, Articulo_Id, Articulo_Nombre) Values (@p0, 'G1', 'Silla')", vEmpresa);
+            Escalar("Insert Into Factura_Detalle_Pendiente_Entrega (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Entregado) Values (@p0, 1, 1, 1, 1, 1, 'G1', 5, 2)", vEmpresa);
+
+            var vDatos = new TReport().Generar_Reporte(_Llave, new TParamRep { Tipo = TTipoReporte.ArticulosEnValePendiente, Empresa = vEmpresa, Sucursales = "1" });
+            var vFilas = vDatos.Tables["ArticuloEnValePendiente"].Rows;
+            Assert.Equal(1, vFilas.Count);
+            Assert.Equal(3.0, Convert.ToDouble(vFilas[0]["Pendiente"]));
+        }
+
+        [Fact]
         public void Bancos_CuentasGuardarYConsultar()
         {
             var vCuenta = new TRegCBCuentas { Empresa = Empresa, ID = _Numero, Nombre = "Cuenta corriente", Moneda = 1, Saldo_Inicial = 2500 };
