@@ -53,7 +53,10 @@ Public Class TArticuloSustitutoDetalle
         Try
             Dim Upd As New TUpdate(_Transaccion.Conexion)
 
-            Upd.Table = "Articulo_Sustituto"
+            Upd.Table = "Articulo_Sustituto_Detalle"
+
+            Upd.SetValue("Sustituto_Tipo", New TValue(_Cols.Sustituto_Tipo))
+            Upd.SetValue("Sustituto_Fec_Actualizacion", New TValue(Now))
 
             Upd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
             Upd.Where(New TField("Sustituto_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Sustituto_Id))

@@ -223,6 +223,19 @@ Public Class ArticuloTests
         Assert.Equal(2, CInt(Escalar("Select Count(*) From Articulo_Imagenes Where Emp_Id = @p0 And Articulo_Id = 'G' And Imagen_Path In ('G--1.jpg', 'G--2.jpg')", vEmpresa)))
         Assert.Equal("G--1.jpg", Escalar("Select Imagen_Path From Articulo_Imagenes Where Emp_Id = @p0 And Imagen_Principal = 1", vEmpresa))
     End Sub
+
+    <Fact>
+    Public Sub ArticuloSustitutoDetalle_Modify_CambiaElTipo()
+        Dim vDetalle As New TArticuloSustitutoDetalle(Conexion())
+        vDetalle.Col.Emp_Id = Empresa_Nueva()
+        vDetalle.Col.Sustituto_Id = 1
+        vDetalle.Col.Articulo_Id = "A1"
+        vDetalle.Col.Sustituto_Tipo = "G"
+        Assert.True(vDetalle.Insert(), vDetalle.MSG_Error)
+        vDetalle.Col.Sustituto_Tipo = "E"
+        Assert.True(vDetalle.Modify(), vDetalle.MSG_Error)
+        Assert.Equal("E", Escalar("Select Sustituto_Tipo From Articulo_Sustituto_Detalle Where Emp_Id = @p0 And Sustituto_Id = 1 And Articulo_Id = 'A1'", vDetalle.Col.Emp_Id))
+    End Sub
 End Class
 
 Public Class CatalogoTests
