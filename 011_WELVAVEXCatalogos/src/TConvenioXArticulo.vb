@@ -62,7 +62,11 @@ Public Class TConvenioXArticulo
             Dim QUpdate As New TUpdate(_Transaccion.Conexion)
             With QUpdate
                 .Table = "Convenio_x_Articulo"
-                .Where(New TField("Aseguradora_Poliza_Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
+                .SetValue("Convenio_Id", New TValue(_Cols.Convenio_Id))
+                .SetValue("Articulo_Id", New TValue(_Cols.Articulo_Id))
+                .SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
+                .SetValue("ArticuloCon_Fec_Actualizacion", New TValue(Now))
+                .Where(New TField("Convenio_x_Articulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 
                 If .Execute Then
 

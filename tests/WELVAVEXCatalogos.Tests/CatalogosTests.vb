@@ -720,4 +720,15 @@ Public Class AseguradoraTests
         Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
         Assert.Equal(12.0, CDbl(Escalar("Select Aseguradora_Articulo_Descuento From Aseguradora_Articulo Where Aseguradora_Articulo_Id = @p0", vEnlace.Col.Id)))
     End Sub
+
+    <Fact>
+    Public Sub ConvenioXArticulo_Modify_CambiaElArticulo()
+        Dim vEnlace As New TConvenioXArticulo(Conexion())
+        vEnlace.Col.Convenio_Id = Empresa_Nueva()
+        vEnlace.Col.Articulo_Id = "A1"
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        vEnlace.Col.Articulo_Id = "A2"
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.Equal("A2", Escalar("Select Articulo_Id From Convenio_x_Articulo Where Convenio_x_Articulo_Id = @p0", vEnlace.Col.Id))
+    End Sub
 End Class
