@@ -57,6 +57,11 @@ Public Class TConvenioXCadena
         Try
             Dim oUpdate As New TUpdate(_Transaccion.Conexion)
             oUpdate.Table = "Convenio_x_Cadena"
+            oUpdate.SetValue("Convenio_Id", New TValue(_Cols.Convenio_Id))
+            oUpdate.SetValue("Cadena_Id", New TValue(_Cols.Cadena_Id))
+            oUpdate.SetValue("Cliente_Id", New TValue(_Cols.Cliente_Id))
+            oUpdate.SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
+            oUpdate.SetValue("Convenio_Fec_Actualizacion", New TValue(Now))
 
             oUpdate.Where(New TField("Convenio_x_Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
 

@@ -731,4 +731,16 @@ Public Class AseguradoraTests
         Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
         Assert.Equal("A2", Escalar("Select Articulo_Id From Convenio_x_Articulo Where Convenio_x_Articulo_Id = @p0", vEnlace.Col.Id))
     End Sub
+
+    <Fact>
+    Public Sub ConvenioXCadena_Modify_CambiaElCliente()
+        Dim vEnlace As New TConvenioXCadena(Conexion())
+        vEnlace.Col.Convenio_Id = Empresa_Nueva()
+        vEnlace.Col.Cadena_Id = 1
+        vEnlace.Col.Cliente_Id = 10
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        vEnlace.Col.Cliente_Id = 20
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.Equal(20, CInt(Escalar("Select Cliente_Id From Convenio_x_Cadena Where Convenio_x_Cadena_Id = @p0", vEnlace.Col.Id)))
+    End Sub
 End Class
