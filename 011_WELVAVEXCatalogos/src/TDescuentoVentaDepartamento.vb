@@ -66,6 +66,9 @@ Public Class TDescuentoVentaDepartamento
 
                 .Table = "Descuento_Venta_Departamento"
 
+                ' All three columns are the key, so only the update timestamp changes.
+                .SetValue("Descuento_Fec_Actualizacion", New TValue(Now))
+
                 ' All three key columns are filtered so that only the single link is affected.
                 .Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("Descuento_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Descuento_Id))

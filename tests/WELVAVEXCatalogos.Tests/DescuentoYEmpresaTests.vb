@@ -65,4 +65,16 @@ Public Class DescuentoYEmpresaTests
         Assert.Equal("Comercio", Escalar("Select Actividad_Nombre From FE_Actividad_Economica Where Emp_Id = @p0 And Actividad_Id = 'A2'", vEmpresa))
     End Sub
 
+    <Fact>
+    Public Sub DescuentoDepartamento_Modify_SellaLaFecha()
+        Dim vDepto As New TDescuentoVentaDepartamento(Conexion())
+        vDepto.Col.Emp_Id = Empresa_Nueva()
+        vDepto.Col.Descuento_Id = 7
+        vDepto.Col.Depto_Id = 3
+        Assert.True(vDepto.Insert(), vDepto.MSG_Error)
+        Escalar("Update Descuento_Venta_Departamento Set Descuento_Fec_Actualizacion = Null Where Emp_Id = @p0", vDepto.Col.Emp_Id)
+        Assert.True(vDepto.Modify(), vDepto.MSG_Error)
+        Assert.False(IsDBNull(Escalar("Select Descuento_Fec_Actualizacion From Descuento_Venta_Departamento Where Emp_Id = @p0", vDepto.Col.Emp_Id)))
+    End Sub
+
 End Class
