@@ -61,7 +61,11 @@ Public Class TDescuentoVentaLaboratorioCadena
         Try
             Dim Query As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
             Query.Table = "Laboratorio_Descuento_Venta_Cadena"
-            Query.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
+            Query.SetValue("Laboratorio_Descuento_Venta_Id", New TValue(_Cols.DescuentoVenta))
+            Query.SetValue("Cadena_Id", New TValue(_Cols.Cadena))
+            Query.SetValue("Cliente_Id", New TValue(_Cols.Cliente))
+            Query.SetValue("Laboratorio_Fec_Actualizacion", New TValue(Now))
+            Query.Where(New TField("Laboratorio_Descuento_Venta_Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Query.Execute Then
                 Return True
             End If

@@ -77,4 +77,16 @@ Public Class DescuentoYEmpresaTests
         Assert.False(IsDBNull(Escalar("Select Descuento_Fec_Actualizacion From Descuento_Venta_Departamento Where Emp_Id = @p0", vDepto.Col.Emp_Id)))
     End Sub
 
+    <Fact>
+    Public Sub DescuentoLaboratorioCadena_Modify_CambiaElCliente()
+        Dim vEnlace As New TDescuentoVentaLaboratorioCadena(Conexion())
+        vEnlace.Col.DescuentoVenta = Empresa_Nueva()
+        vEnlace.Col.Cadena = 1
+        vEnlace.Col.Cliente = 10
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        vEnlace.Col.Cliente = 20
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.Equal(20, CInt(Escalar("Select Cliente_Id From Laboratorio_Descuento_Venta_Cadena Where Laboratorio_Descuento_Venta_Cadena_Id = @p0", vEnlace.Col.Id)))
+    End Sub
+
 End Class
