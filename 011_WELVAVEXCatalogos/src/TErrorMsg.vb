@@ -137,8 +137,8 @@ Public Class TErrorMsg
         End Try
     End Function
     ''' <summary>
-    ''' Returns True even when no row matches, so callers must check Eof. Col is reset afterwards
-    ''' and does not hold a listed row.
+    ''' Lists the records of the company in Param.Empresa. Returns True even when no row matches,
+    ''' so callers must check Eof. Col is reset afterwards and does not hold a listed row.
     ''' </summary>
     Public Overrides Function List(ByVal Param As WELVAVEX.AccesoTablas.ParamFilter) As Boolean
         Try
@@ -153,7 +153,7 @@ Public Class TErrorMsg
             _select.Selected(New TField("A", "Caja_id"))
             _select.Selected(New TField("A", "Error_Maquina"))
             _select.From(New TFrom("Error_Msg", "A", True))
-            _select.Where(New TField("A", "Error_id"), OperadoresFiltros.IGUAL, New AccesoDatos.TValue(_Cols.Error_id))
+            _select.Where(New TField("A", "Emp_id"), OperadoresFiltros.IGUAL, New AccesoDatos.TValue(Param.Empresa))
             If _select.Open Then
                 _Eof = (_select.RowCount <= 0)
                 Me.Clear()

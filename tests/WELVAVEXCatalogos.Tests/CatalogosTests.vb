@@ -552,6 +552,18 @@ Public Class CatalogoTests
         Assert.Equal("M", Assert.Single(vLista).Nombre)
         Assert.Equal("", vLista(0).Imagen)
     End Sub
+
+    <Fact>
+    Public Sub ErrorMsg_List_DaLosErroresDeLaEmpresa()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Error_Msg Where Emp_id = @p0", vEmpresa)
+        For Each vId In {1, 2}
+            Escalar("Insert Into Error_Msg (Error_id, Error_MSG, Emp_id) Values (@p0, 'Falla', @p1)", vId, vEmpresa)
+        Next
+        Dim vErrores As New TErrorMsg(Conexion())
+        Assert.True(vErrores.List(New ParamFilter With {.Empresa = vEmpresa}), vErrores.MSG_Error)
+        Assert.Equal(2, vErrores.Data.Tables(0).Rows.Count)
+    End Sub
 End Class
 
 Public Class AutorizadorYPreciosTests
