@@ -53,6 +53,8 @@ Public Class TPromocionVolumenTipoCliente
 
             Sql.Table = "Promocion_Volumen_Tipo_Cliente"
 
+            Sql.SetValue("Promocion_Activo", New TValue(Me._Cols.Activo))
+            Sql.SetValue("Promocion_Fec_Actualizacion", New TValue(Now))
             Sql.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Emp_Id))
             Sql.Where(New TField("Promocion_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Promocion_Id))
             Sql.Where(New TField("Tipo_Cliente_Id"), OperadoresFiltros.Igual, New TValue(Me._Cols.Tipo_Cliente))

@@ -53,4 +53,16 @@ Public Class AlertaYPromocionTests
         Assert.Equal(0, CInt(vGrupos.Data.Tables(0).Rows(0)("Asociado")))
     End Sub
 
+
+    <Fact>
+    Public Sub PromocionVolumenTipoCliente_Modify_GuardaElActivo()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Promocion_Volumen_Tipo_Cliente Where Emp_Id = @p0", vEmpresa)
+        Dim vEnlace As New TPromocionVolumenTipoCliente(Conexion())
+        vEnlace.Col = New TRegPromocionVolumenTipoCliente With {.Emp_Id = vEmpresa, .Promocion_Id = 1, .Tipo_Cliente = 2, .Activo = True}
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        vEnlace.Col.Activo = False
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.False(CBool(Escalar("Select Promocion_Activo From Promocion_Volumen_Tipo_Cliente Where Emp_Id = @p0", vEmpresa)))
+    End Sub
 End Class
