@@ -158,11 +158,27 @@ Public Class TVideoProgramaXSucursal
             mList.Selected(New TField("A", "Emp_Id"))
             mList.Selected(New TField("A", "Suc_Id"))
             mList.Selected(New TField("A", "Programa_Id"))
+            ' The video, dates, hours and days that Record_Load reads come from the program.
+            mList.Selected(New TField("B", "Video_Id"))
+            mList.Selected(New TField("B", "Video_Fecha_Inicio"))
+            mList.Selected(New TField("B", "Video_Fecha_Final"))
+            mList.Selected(New TField("B", "Video_Hora_Inicio"))
+            mList.Selected(New TField("B", "Video_Hora_Final"))
+            mList.Selected(New TField("B", "Video_Dia1"))
+            mList.Selected(New TField("B", "Video_Dia2"))
+            mList.Selected(New TField("B", "Video_Dia3"))
+            mList.Selected(New TField("B", "Video_Dia4"))
+            mList.Selected(New TField("B", "Video_Dia5"))
+            mList.Selected(New TField("B", "Video_Dia6"))
+            mList.Selected(New TField("B", "Video_Dia7"))
             ' Detalle de filtro
             mList.From(New TFrom("Video_Programa_x_Sucursal", "A", True))
-            mList.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
-            mList.Where(New TField("Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
-            mList.Where(New TField("Programa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Programa_Id))
+            mList.From(New TFrom("Video_Programa", "B", True))
+            mList.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
+            mList.Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+            mList.Where(New TField("A", "Programa_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Programa_Id))
+            mList.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            mList.Where(New TField("B", "Programa_Id"), OperadoresFiltros.Igual, New TField("A", "Programa_Id"))
 
             ' All three key parts of Col must be set beforehand. The match is on the exact link.
             If mList.Open Then

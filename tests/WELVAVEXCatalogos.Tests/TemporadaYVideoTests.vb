@@ -159,4 +159,18 @@ Public Class TemporadaYVideoTests
         Assert.Equal("otono.mp4", vLeido.Col.Nombre)
     End Sub
 
+
+    <Fact>
+    Public Sub VideoProgramaXSucursal_ListKey_CargaElVideoDelPrograma()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Video_Programa Where Emp_Id = @p0", vEmpresa)
+        Escalar("Delete From Video_Programa_x_Sucursal Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Video_Programa (Emp_Id, Programa_Id, Programa_Nombre, Video_Id, Video_Fecha_Inicio, Video_Dia1) Values (@p0, 4, 'Tarde', 9, @p1, 1)", vEmpresa, #2/1/2026#)
+        Escalar("Insert Into Video_Programa_x_Sucursal (Emp_Id, Programa_Id, Suc_Id) Values (@p0, 4, 3)", vEmpresa)
+        Dim vEnlace As New TVideoProgramaXSucursal(Conexion())
+        vEnlace.Col = New TRegVideoProgramaXSucursal With {.Emp_Id = vEmpresa, .Programa_Id = 4, .Suc_Id = 3}
+        Assert.True(vEnlace.ListKey(), vEnlace.MSG_Error)
+        Assert.Equal(9, vEnlace.Col.Video_Id)
+        Assert.Equal(#2/1/2026#, vEnlace.Col.Fecha_Inicio)
+    End Sub
 End Class
