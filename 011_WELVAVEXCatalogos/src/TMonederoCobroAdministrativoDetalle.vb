@@ -67,6 +67,7 @@ Public Class TMonederoCobroAdministrativoDetalle
                 Dim Cmd As New TUpdate(_Transaccion.Conexion)
                 Cmd.Table = "Monedero_Cobro_Administrativo_Detalle"
 
+                Cmd.SetValue("Fec_Actualizacion", New TValue(Now))
                 Cmd.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_id))
                 Cmd.Where(New TField("Cobro_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Cobro_Id))
                 Cmd.Where(New TField("Monedero_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Monedero_Id))

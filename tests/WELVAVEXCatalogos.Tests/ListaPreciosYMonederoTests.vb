@@ -152,4 +152,16 @@ Public Class ListaPreciosYMonederoTests
         Assert.True(vLista IsNot Nothing, vMotivo.MSG_Error)
         Assert.Equal("Vencido", vLista.Single().Descripcion)
     End Sub
+
+    <Fact>
+    Public Sub MonederoCobroAdministrativoDetalle_Modify_ActualizaLaFecha()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Delete From Monedero_Cobro_Administrativo_Detalle Where Emp_Id = @p0", vEmpresa)
+        Escalar("Insert Into Monedero_Cobro_Administrativo_Detalle (Emp_Id, Cobro_Id, Monedero_Id, Fec_Actualizacion) Values (@p0, 1, 2, @p1)", vEmpresa, #1/1/2020#)
+        Dim vDetalle As New TMonederoCobroAdministrativoDetalle(Conexion())
+        vDetalle.Col = New TRegMonederoCobroAdministrativoDetalle With {.Emp_id = vEmpresa, .Cobro_Id = 1, .Monedero_Id = 2}
+        Assert.True(vDetalle.Modify(), vDetalle.MSG_Error)
+        Assert.True(CDate(Escalar("Select Fec_Actualizacion From Monedero_Cobro_Administrativo_Detalle Where Emp_Id = @p0", vEmpresa)) > #1/1/2020#)
+    End Sub
+
 End Class
