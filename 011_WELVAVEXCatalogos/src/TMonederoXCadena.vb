@@ -64,8 +64,13 @@ Public Class TMonederoXCadena
         Try
             Dim Cmd As New TUpdate(_Transaccion.Conexion)
             Cmd.Table = "Monedero_Plan_x_Cadena"
+            Cmd.SetValue("Monedero_Id", New TValue(_Cols.Monedero_Id))
+            Cmd.SetValue("Cadena_Id", New TValue(_Cols.Cadena_Id))
+            Cmd.SetValue("Cliente_Id", New TValue(_Cols.Cliente_Id))
+            Cmd.SetValue("Usuario_Id", New TValue(_Cols.Usuario_Id))
+            Cmd.SetValue("Fec_Actualizacion", New TValue(Now))
 
-            Cmd.Where(New TField("Aseguradora_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
+            Cmd.Where(New TField("Monedero_Plan_x_Cadena_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Id))
             If Cmd.Execute Then
                 Return True
             Else

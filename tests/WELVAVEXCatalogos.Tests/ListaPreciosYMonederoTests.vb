@@ -164,4 +164,15 @@ Public Class ListaPreciosYMonederoTests
         Assert.True(CDate(Escalar("Select Fec_Actualizacion From Monedero_Cobro_Administrativo_Detalle Where Emp_Id = @p0", vEmpresa)) > #1/1/2020#)
     End Sub
 
+    <Fact>
+    Public Sub MonederoXCadena_Modify_CambiaElCliente()
+        Dim vMonedero = New Random().Next(100000, Integer.MaxValue)
+        Dim vEnlace As New TMonederoXCadena(Conexion())
+        vEnlace.Col = New TRegMonederoPlanXCadena With {.Monedero_Id = vMonedero, .Cadena_Id = 3, .Cliente_Id = 10, .Usuario_Id = 1}
+        Assert.True(vEnlace.Insert(), vEnlace.MSG_Error)
+        Assert.True(vEnlace.ListKey_Cliente(), vEnlace.MSG_Error)
+        vEnlace.Col.Cliente_Id = 11
+        Assert.True(vEnlace.Modify(), vEnlace.MSG_Error)
+        Assert.Equal(11, CInt(Escalar("Select Cliente_Id From Monedero_Plan_x_Cadena Where Monedero_Id = @p0", vMonedero)))
+    End Sub
 End Class
