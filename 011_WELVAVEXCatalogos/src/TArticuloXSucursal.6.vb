@@ -227,13 +227,13 @@ Partial Public Class TArticuloXSucursal
         Dim expImpuesto As New TExpOperation(New TField("A", "AxS_Precio" & pPrecio.ToString()), OperacionExp.Mult, New TExpOperation(New TIsNull(New TSum(New TField("D", "Impuesto_Porcentaje")), New TValue(0)), OperacionExp.Div, New TValue(Cien_Porciento)), "Impuesto")
         Dim expPrecioTotal As New TExpOperation(New TField("A", "AxS_Precio" & pPrecio.ToString()), OperacionExp.Suma, expImpuesto, "Precio_Total")
 
-        ' These are inner joins, so a branch with no sales-tax rows for the item drops out
-        ' entirely. The IsNull below only covers a null sum.
-        Dim joinImpArticulo As New TJoin(TTipoJoin.Inner, "Impuesto_Articulo", "C", True)
+        ' Left joins keep a branch with no sales-tax rows for the item; its null sum becomes 0
+        ' through the IsNull above.
+        Dim joinImpArticulo As New TJoin(TTipoJoin.Left, "Impuesto_Articulo", "C", True)
         joinImpArticulo.Where(New TField("C", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         joinImpArticulo.Where(New TField("C", "Articulo_Id"), OperadoresFiltros.Igual, New TField("A", "Articulo_Id"))
 
-        Dim joinImpSucursal As New TJoin(TTipoJoin.Inner, "Impuesto_Sucursal", "D", True)
+        Dim joinImpSucursal As New TJoin(TTipoJoin.Left, "Impuesto_Sucursal", "D", True)
         joinImpSucursal.Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
         joinImpSucursal.Where(New TField("D", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
         joinImpSucursal.Where(New TField("D", "Impuesto_Id"), OperadoresFiltros.Igual, New TField("C", "Impuesto_Id"))

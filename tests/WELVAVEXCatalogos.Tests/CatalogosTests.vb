@@ -717,6 +717,22 @@ Public Class ArticuloXSucursalTests
             Assert.Equal(CInt(vFila("Nivel3_Id")), CInt(vFila("Suc_Id")))
         Next
     End Sub
+
+    <Fact>
+    Public Sub PreciosPorSucursal_ArticuloSinImpuesto_TieneDetalleDeNiveles()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vCodigo = "X" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Escalar("Insert Into Parametro_Generales (Parametro_Nombre, Parametro_Valor) Select 'Precio1_name', 'Detalle' Where Not Exists (Select 1 From Parametro_Generales Where Parametro_Nombre = 'Precio1_name')")
+        Escalar("Insert Into Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 'Forma_Precio_Ult_Costo', 'NO')", vEmpresa)
+        Escalar("Insert Into Articulo_x_Sucursal (Emp_Id, Suc_Id, Articulo_Id, AxS_Precio1, AxS_Margen1, AxS_Costo_Actual, AxS_Precio_Fijo) Values (@p0, 7, @p1, 100, 25, 80, 0)", vEmpresa, vCodigo)
+        Dim vPrecios As New TArticuloXSucursal(Conexion())
+        vPrecios.Col.Emp_Id = vEmpresa
+        vPrecios.Col.Articulo_Id = vCodigo
+        Assert.True(vPrecios.Lista_Precios_Costo_x_Sucursal(), vPrecios.MSG_Error)
+        Dim vDetalle = vPrecios.Data.Tables("AXS_PRECIOS_DETALLE")
+        Assert.Equal(1, vDetalle.Rows.Count)
+        Assert.Equal(100.0, CDbl(vDetalle.Rows(0)("Precio_Total")))
+    End Sub
 End Class
 
 Public Class AseguradoraTests
