@@ -222,13 +222,20 @@ Public Class TCentroDespacho
         Try
             Dim QBodegas_No As New TQuery(_Transaccion.Conexion)
             With QBodegas_No
-                ' There is no filter on Centro_Despacho_Bodega here, so every warehouse of the
-                ' company and branch is returned, linked or not.
+                ' The left join finds a link of the warehouse to any centre of the branch, as
+                ' Relacionar_Bodega refuses those; only warehouses without one are returned.
+                Dim J1 As New TJoin(TTipoJoin.Left, "Centro_Despacho_Bodega", "B", True)
+                J1.Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+                J1.Where(New TField("B", "Suc_Id"), OperadoresFiltros.Igual, New TField("A", "Suc_Id"))
+                J1.Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Igual, New TField("A", "Bodega_Id"))
+
                 .Selected(New TField("A", "Bodega_Id", "Id"))
                 .Selected(New TField("A", "Bodega_Nombre", "Nombre"))
                 .From(New TFrom("Bodega", "A", True))
+                .From(J1)
                 .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))
                 .Where(New TField("A", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Suc_Id))
+                .Where(New TField("B", "Bodega_Id"), OperadoresFiltros.Es_Nulo, New TValue("NULL"))
 
                 If Not .Open() Then
                     Throw New Exception(.MSG_Error)

@@ -81,4 +81,18 @@ Public Class SucursalYTallerTests
         Assert.Equal("1-01-05", vCuenta.Col.Cuenta_Conta)
     End Sub
 
+    <Fact>
+    Public Sub BodegasSinRelacionar_DejaFueraLasLigadasAUnCentro()
+        Dim vEmpresa = Empresa_Nueva()
+        Escalar("Insert Into Bodega (Emp_Id, Suc_Id, Bodega_Id, Bodega_Nombre) Values (@p0, 7, 1, 'Principal'), (@p0, 7, 2, 'Patio')", vEmpresa)
+        Escalar("Insert Into Centro_Despacho_Bodega (Emp_Id, Suc_Id, Centro_Id, Bodega_Id) Values (@p0, 7, 1, 1)", vEmpresa)
+        Dim vCentro As New TCentroDespacho(Conexion())
+        vCentro.Col.Emp_Id = vEmpresa
+        vCentro.Col.Suc_Id = 7
+        vCentro.Col.Centro_Id = 2
+        Assert.True(vCentro.Lista_Bodegas_Sin_Relacionar(), vCentro.MSG_Error)
+        Assert.Equal(1, vCentro.Data.Tables(0).Rows.Count)
+        Assert.Equal(2, CInt(vCentro.Data.Tables(0).Rows(0)("Id")))
+    End Sub
+
 End Class
