@@ -244,7 +244,7 @@ Partial Public Class TCargaXTabla
                                                                          ". El valor debe ser alguno de los siguientes valores  " & String.Join(",", {pValoresXDefecto}) & ".|"), " "), " "))
 
                 .Where(New TField("MsgError"), OperadoresFiltros.Igual, New TValue(""))
-                .Where(New TField(pColumna), OperadoresFiltros.En, New TConjunto(pValoresXDefecto))
+                .Where(New TField(pColumna), OperadoresFiltros.No_En, New TConjunto(pValoresXDefecto))
                 If Not .Execute Then
                     Throw New Exception(.MSG_Error)
                 End If

@@ -564,6 +564,23 @@ Public Class CatalogoTests
         Assert.True(vErrores.List(New ParamFilter With {.Empresa = vEmpresa}), vErrores.MSG_Error)
         Assert.Equal(2, vErrores.Data.Tables(0).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub CargaMasiva_ValorFueraDeLaLista_SeMarcaSoloEnSuFila()
+        ' The uploads name their staging index after the staging table, which the stand-in cannot create, so the
+        ' check runs on a staging table of its own.
+        Dim vTabla = "Temp_Valida_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Escalar("Create Table " & vTabla & " (Linea varchar(10), estado varchar(500), MsgError varchar(500))")
+        Escalar("Insert Into " & vTabla & " (Linea, estado, MsgError) Values ('1', 'A', ''), ('2', 'Z', '')")
+        Try
+            GetType(TCargaXTabla).GetMethod("Validar_Varchar_Text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                Invoke(New TCargaXTabla(Conexion()), {"estado", 1, "'A','I'", vTabla, "varchar"})
+            Assert.Equal(1, CInt(Escalar("Select Count(*) From " & vTabla & " Where MsgError <> ''")))
+            Assert.Equal("2", Escalar("Select Linea From " & vTabla & " Where MsgError <> ''"))
+        Finally
+            Escalar("Drop Table " & vTabla)
+        End Try
+    End Sub
 End Class
 
 Public Class AutorizadorYPreciosTests
