@@ -893,17 +893,18 @@ Inherits WELVAVEX.AccesoTablas.TManagerTable
     End Function
 
     ''' <summary>
-    ''' There is no filter, so this returns True whenever Campo_Custom holds any row at all,
-    ''' whatever _Cols contains. A failed query or an exception returns False, the same as no rows.
+    ''' Returns True when articulo_especif_definicion holds the specification _Cols.Espec_Id. A
+    ''' failed query or an exception returns False, the same as no rows.
     ''' </summary>
     Private Function ExisteEspecificacionCustom() As Boolean
         Dim Tran As WELVAVEX.AccesoDatos.TQuery
         Try
             Tran = New WELVAVEX.AccesoDatos.TQuery(_Transaccion.Conexion)
             With Tran
-                .Selected(New WELVAVEX.AccesoDatos.TField("A", "Campo_Id", "Id"))
+                .Selected(New WELVAVEX.AccesoDatos.TField("A", "Espec_Id", "Id"))
 
-                .From(New TFrom("Campo_Custom", "A", True))
+                .From(New TFrom("articulo_especif_definicion", "A", True))
+                .Where(New TField("A", "Espec_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New TValue(_Cols.Espec_Id))
 
                 If .Open Then
                     Return .RowCount > 0

@@ -323,4 +323,16 @@ Public Class CatalogoAux23Tests
         Dim entregaId = Id(New WCFCatalogoAux3().Entrega_Direcciones_Insert(llave, direccion))
         Assert.Equal("Calle 1", New WCFCatalogoAux3().Entrega_Direcciones_ListKey(llave, Emp, entregaId).Direccion)
     End Sub
+
+    <Fact>
+    Public Sub Aux3_EspecificacionCustomNueva_SeInsertaAunqueHayaCamposCustom()
+        Dim llave = Token()
+        Escalar("Insert Into Campo_Custom (Emp_Id, Tabla_Id, Campo_Id, Campo_Nombre, Campo_Tipo) Values (@p0, 1, 1, 'Color', 1)", Emp)
+        Dim nombre = "Espec " & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim datos As New DataSet
+        datos.Tables.Add().Columns.AddRange({New DataColumn("Nombre"), New DataColumn("Tipo")})
+        datos.Tables(0).Rows.Add(nombre, "Texto")
+        Assert.Equal("", New WCFCatalogoAux3().Especificacion_ActualizarEspecificacionCustom(llave, datos, 1, 1))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From articulo_especif_definicion Where Espec_Nombre = @p0", nombre)))
+    End Sub
 End Class
