@@ -318,7 +318,7 @@ Public Class TFacturaObservacion
         Try
 
             ' This must map ids to the same menu ids as VerificarMenu, so that the menu
-            ' created for a remark is the one deleted with it. It covers ids 1 to 44. Any
+            ' created for a remark is the one deleted with it. It covers ids 1 to 47. Any
             ' other id leaves idmenu at 0, and BorrarMenu is then asked to delete menu 0.
             Select Case _Cols.Observ_Id
                 Case 1
@@ -410,6 +410,12 @@ Public Class TFacturaObservacion
                     idmenu = 2042
                 Case 44
                     idmenu = 2043
+                Case 45
+                    idmenu = 2044
+                Case 46
+                    idmenu = 2045
+                Case 47
+                    idmenu = 2046
             End Select
 
             ' Custom values and columns are deleted before the Factura_Observacion row because

@@ -117,4 +117,18 @@ Public Class ImpuestoYKioscoTests
         Assert.Equal("factura.xml", Escalar("Select Archivo_Valor From Factura_Observacion_Archivo Where Emp_Id = @p0", vEmpresa))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From Factura_Observacion_Archivo Where Emp_Id = @p0", vEmpresa)))
     End Sub
+
+    ' Remark 47 has menu 2046 (VerificarMenu): removing the remark removes that menu and its rights.
+    <Fact>
+    Public Sub FacturaObservacion_Remove_DelId47_BorraSuMenu2046()
+        Escalar("Delete From Seg_Menu_x_Rol Where Modulo_Id = 1 And Menu_Id = 2046")
+        Escalar("Delete From Seg_Menu Where Modulo_Id = 1 And Menu_Id = 2046")
+        Escalar("Insert Into Seg_Menu (Modulo_Id, Menu_Id, Menu_Padre, Menu_Nombre) Values (1, 2046, 294, 'Observacion 47')")
+        Escalar("Insert Into Seg_Menu_x_Rol (Modulo_Id, Menu_Id, Rol_Id) Values (1, 2046, 9470)")
+        Dim vObservacion As New TFacturaObservacion(Conexion())
+        vObservacion.Col.Observ_Id = 47
+        Assert.True(vObservacion.Remove(), vObservacion.MSG_Error)
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Seg_Menu Where Modulo_Id = 1 And Menu_Id = 2046")))
+        Assert.Equal(0, CInt(Escalar("Select Count(*) From Seg_Menu_x_Rol Where Modulo_Id = 1 And Menu_Id = 2046")))
+    End Sub
 End Class
