@@ -184,11 +184,13 @@ Partial Public Class TCatalogo
         Return Respuesta
     End Function
 
-    Public Function Proveedor_Formato_Archivo_Encabezado_Delete(ByVal pConexion As String) As String
+    Public Function Proveedor_Formato_Archivo_Encabezado_Delete(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pFormato_Archivo_Id As Integer) As String
         Dim Respuesta As String = ""
         Try
             If ValidarConexion(pConexion) Then
                 Dim t As TProveedor_Formato_Archivo_Encabezado = New TProveedor_Formato_Archivo_Encabezado(_Transaccion.Conexion)
+                t.Col.Emp_Id = pEmp_Id
+                t.Col.Formato_Archivo_Id = pFormato_Archivo_Id
                 If Not t.Remove Then Respuesta = t.MSG_Error
             Else
                 Respuesta = "Conexion invalid!"
@@ -290,11 +292,13 @@ Partial Public Class TCatalogo
         Return Respuesta
     End Function
 
-    Public Function Proveedor_Ftp_Delete(ByVal pConexion As String) As String
+    Public Function Proveedor_Ftp_Delete(ByVal pConexion As String, ByVal pEmp_Id As Integer, ByVal pFtp_Id As Integer) As String
         Dim Respuesta As String = ""
         Try
             If ValidarConexion(pConexion) Then
                 Dim t As TProveedor_Ftp = New TProveedor_Ftp(_Transaccion.Conexion)
+                t.Col.Emp_Id = pEmp_Id
+                t.Col.FTP_Id = pFtp_Id
                 If Not t.Remove Then Respuesta = t.MSG_Error
             Else
                 Respuesta = "Conexion invalid!"

@@ -67,4 +67,20 @@ Public Class CatalogoFachadaGuardadosTests
     Public Sub EtiquetaDeArticulo_ConLlaveDesconocida_SinDatos()
         Assert.Null(New WCFCatalogo().Articulo_Info_Etiqueta("no-es-una-llave", 82505, "ART-82505"))
     End Sub
+
+    ' Supplier file layouts and FTP sites: a delete removes the one of the company and id given, and not the other.
+    <Fact>
+    Public Sub FormatoArchivoYFtpDeProveedor_SeBorraElIndicado()
+        Dim llave = Token()
+        Dim detalle As New DataSet
+        detalle.Tables.Add(New DataTable)
+        Dim formatos = {"Pedidos", "Precios"}.Select(Function(n) CInt(New TCatalogo().Proveedor_Formato_Archivo_Encabezado_Insert(llave, New TRegProveedor_Formato_Archivo_Encabezado With {.Emp_Id = 82591, .Formato_Archivo_Nombre = n, .Formato_Archivo_Formato = "TXT", .Detalle = detalle}).Substring(3))).ToArray()
+        Assert.Equal("", New TCatalogo().Proveedor_Formato_Archivo_Encabezado_Delete(llave, 82591, formatos(0)))
+        Assert.Null(New TCatalogo().Proveedor_Formato_Archivo_Encabezado_ListKey(llave, 82591, formatos(0)))
+        Assert.NotNull(New TCatalogo().Proveedor_Formato_Archivo_Encabezado_ListKey(llave, 82591, formatos(1)))
+        Dim ftps = {"Ftp 1", "Ftp 2"}.Select(Function(n) CInt(New TCatalogo().Proveedor_Ftp_Insert(llave, New TRegProveedor_Ftp With {.Emp_Id = 82591, .FTP_Nombre = n}).Substring(3))).ToArray()
+        Assert.Equal("", New TCatalogo().Proveedor_Ftp_Delete(llave, 82591, ftps(0)))
+        Assert.Null(New TCatalogo().Proveedor_Ftp_ListKey(llave, 82591, ftps(0)))
+        Assert.NotNull(New TCatalogo().Proveedor_Ftp_ListKey(llave, 82591, ftps(1)))
+    End Sub
 End Class
