@@ -18,7 +18,7 @@ Partial Public Class TCatalogo
 #Region "Banco_Cuenta_Deposito"
 
     ''' <summary>
-    ''' Inserts pDatos as a deposit account row. Returns "ID:" plus Banco_Id on success, MSG_Error
+    ''' Inserts pDatos as a deposit account row. Returns "ID:" plus Cuenta_Id on success, MSG_Error
     ''' when Insert fails, "Conexion invalid!" when ValidarConexion fails, or the exception text.
     ''' Tarjeta_Insert and Autorizador_Tarjeta_Insert keep the same contract.
     ''' </summary>
@@ -33,9 +33,10 @@ Partial Public Class TCatalogo
                 If Not Tabla.Insert() Then
                     Msg = Tabla.MSG_Error
                 Else
-                    ' Banco_Id is read from Col after Insert returns True, so a key of 7 gives
-                    ' "ID:7". A leading "ID:" is what marks success to the caller.
-                    Msg = "ID:" & Tabla.Col.Banco_Id
+                    ' Cuenta_Id, the number Insert gave the new account within its bank, is read
+                    ' from Col after Insert returns True, so a key of 7 gives "ID:7". A leading
+                    ' "ID:" is what marks success to the caller.
+                    Msg = "ID:" & Tabla.Col.Cuenta_Id
                 End If
             Else
                 Msg = "Conexion invalid!"
@@ -113,13 +114,14 @@ Partial Public Class TCatalogo
     ''' Returns Nothing when the connection is invalid, when ListKey returns False, or on any
     ''' exception. The caller cannot tell these apart, and the exception text is dropped.
     ''' </summary>
-    Public Function Banco_Cuenta_Deposito_ListKey(pConexion As String, pEmp_Id As Integer, pBanco_Id As Integer) As WELVAVEX.AccesoTablas.TRegBancoCuentaDeposito
+    Public Function Banco_Cuenta_Deposito_ListKey(pConexion As String, pEmp_Id As Integer, pBanco_Id As Integer, pCuenta_Id As Integer) As WELVAVEX.AccesoTablas.TRegBancoCuentaDeposito
         Dim Reg As WELVAVEX.AccesoTablas.TRegBancoCuentaDeposito = Nothing
         Try
             If Me.ValidarConexion(pConexion) Then
                 Dim Tabla As New WELVAVEX.Catalogos.TBancoCuentaDeposito(Me._Transaccion.Conexion)
                 Tabla.Col.Emp_Id = pEmp_Id
                 Tabla.Col.Banco_Id = pBanco_Id
+                Tabla.Col.Cuenta_Id = pCuenta_Id
                 If Tabla.ListKey Then
                     Reg = Tabla.Col
                 End If

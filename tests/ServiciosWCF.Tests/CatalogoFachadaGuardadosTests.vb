@@ -83,4 +83,15 @@ Public Class CatalogoFachadaGuardadosTests
         Assert.Null(New TCatalogo().Proveedor_Ftp_ListKey(llave, 82591, ftps(0)))
         Assert.NotNull(New TCatalogo().Proveedor_Ftp_ListKey(llave, 82591, ftps(1)))
     End Sub
+
+    ' Deposit accounts: two accounts at one bank answer their own numbers, and each is read back by its number.
+    <Fact>
+    Public Sub CuentasDeDepositoDeUnBanco_SeLeenPorSuNumero()
+        Dim llave = Token()
+        Dim cuentas = {"Cuenta 1", "Cuenta 2"}.Select(Function(n) CInt(New TCatalogo().Banco_Cuenta_Deposito_Insert(llave, New TRegBancoCuentaDeposito With {.Emp_Id = 82592, .Banco_Id = 1, .Cuenta_Nombre = n}).Substring(3))).ToArray()
+        Assert.Equal(cuentas(0) + 1, cuentas(1))
+        Assert.Equal("Cuenta 1", New TCatalogo().Banco_Cuenta_Deposito_ListKey(llave, 82592, 1, cuentas(0)).Cuenta_Nombre)
+        Assert.Equal("Cuenta 2", New TCatalogo().Banco_Cuenta_Deposito_ListKey(llave, 82592, 1, cuentas(1)).Cuenta_Nombre)
+    End Sub
+
 End Class
