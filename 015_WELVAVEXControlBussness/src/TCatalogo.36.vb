@@ -572,23 +572,27 @@ Partial Public Class TCatalogo
 
 
     ''' <summary>
-    ''' The result is the outcome of Modify_Unitario. An invalid connection and any exception both
-    ''' give False, and no error text is kept.
+    ''' As Ruta_Actualizar_Clientes, the result is empty when Modify_Unitario succeeds, and
+    ''' otherwise its error text, the connection message or the exception text.
     ''' </summary>
     Public Function Ruta_Actualizar_Clientes_Unitario(pConexion As String, pEmp_Id As Integer, pDs As DataSet) As String
         Dim mManager As TRutaCliente
-        Dim _Res As Boolean = False
+        Dim _Msg As String = ""
         Try
             If ValidarConexion(pConexion) Then
                 mManager = New TRutaCliente(Me._Transaccion.Conexion)
-                _Res = mManager.Modify_Unitario(pEmp_Id, pDs)
+                If Not mManager.Modify_Unitario(pEmp_Id, pDs) Then
+                    _Msg = mManager.MSG_Error
+                End If
+            Else
+                _Msg = "Conexión inválida"
             End If
         Catch ex As Exception
-            _Res = False
+            _Msg = ex.Message
         Finally
             _Transaccion.Conexion.Close()
         End Try
-        Return _Res
+        Return _Msg
     End Function
 
     ''' <summary>

@@ -94,4 +94,16 @@ Public Class CatalogoFachadaGuardadosTests
         Assert.Equal("Cuenta 2", New TCatalogo().Banco_Cuenta_Deposito_ListKey(llave, 82592, 1, cuentas(1)).Cuenta_Nombre)
     End Sub
 
+    ' Route customers: a new order saved one by one answers the empty text of success.
+    <Fact>
+    Public Sub RutaClientesUnitario_AlGuardarElOrden_RespondeVacio()
+        Dim clientes As New DataTable
+        clientes.Columns.Add("Ruta_id", GetType(Integer))
+        clientes.Columns.Add("Cliente_id", GetType(Integer))
+        clientes.Columns.Add("Orden", GetType(Integer))
+        clientes.Rows.Add(1, 10, 2)
+        Dim datos As New DataSet
+        datos.Tables.Add(clientes)
+        Assert.Equal("", New TCatalogo().Ruta_Actualizar_Clientes_Unitario(Token(), 82593, datos))
+    End Sub
 End Class
