@@ -1203,14 +1203,15 @@ Public Class TFacturaObservacion
     End Function
 
     ''' <summary>
-    ''' Returns True when the Campo_Custom query returns at least one row. The query has no
-    ''' filter. A failure to open also returns False, after setting _MsgError.
+    ''' Returns True when Factura_Observacion holds the remark _Cols.Observ_Id. A failure to
+    ''' open also returns False, after setting _MsgError.
     ''' </summary>
     Private Function ExisteFacturaObservacionCustom() As Boolean
         Try
             Dim lSql = New TQuery(_Transaccion.Conexion)
-            lSql.Selected(New TField("A", "Campo_Id", "Id"))
-            lSql.From(New TFrom("Campo_Custom", "A", True))
+            lSql.Selected(New TField("A", "Observ_Id", "Id"))
+            lSql.From(New TFrom("Factura_Observacion", "A", True))
+            lSql.Where(New TField("A", "Observ_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Observ_Id))
             If lSql.Open() Then
                 Return lSql.RowCount > 0
             Else

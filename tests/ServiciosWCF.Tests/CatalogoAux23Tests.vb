@@ -335,4 +335,16 @@ Public Class CatalogoAux23Tests
         Assert.Equal("", New WCFCatalogoAux3().Especificacion_ActualizarEspecificacionCustom(llave, datos, 1, 1))
         Assert.Equal(1, CInt(Escalar("Select Count(*) From articulo_especif_definicion Where Espec_Nombre = @p0", nombre)))
     End Sub
+
+    <Fact>
+    Public Sub Aux3_FacturaObservacionCustomNueva_SeInsertaAunqueHayaCamposCustom()
+        Dim llave = Token()
+        Escalar("Insert Into Campo_Custom (Emp_Id, Tabla_Id, Campo_Id, Campo_Nombre, Campo_Tipo) Values (@p0, 1, 2, 'Talla', 1)", Emp)
+        Dim nombre = "Observ " & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim datos As New DataSet
+        datos.Tables.Add().Columns.AddRange({New DataColumn("Nombre"), New DataColumn("Tipo")})
+        datos.Tables(0).Rows.Add(nombre, "1")
+        Assert.Equal("", New WCFCatalogoAux3().FacturaObservacion_ActualizarFacturaObservacionCustom(llave, datos, 1, 1))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Factura_Observacion Where Observ_Nombre = @p0", nombre)))
+    End Sub
 End Class
