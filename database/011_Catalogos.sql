@@ -1462,7 +1462,7 @@ CREATE TABLE Error_Msg (
     Suc_id int NULL,
     Caja_id int NULL,
     Error_Maquina varchar(255) NULL,
-    Error_id bigint NULL
+    Error_id bigint IDENTITY(1,1) NOT NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TEvento.vb:58
@@ -1767,7 +1767,7 @@ CREATE TABLE Monedero_Cobro_Administrativo_Detalle (
     Monedero_Id int NULL,
     Cobro_Id int NULL,
     Fec_Actualizacion datetime NULL,
-    Consecutivo int NULL
+    Consecutivo int IDENTITY(1,1) NOT NULL
 )
 GO
 -- 011_WELVAVEXCatalogos/src/TMonederoXCadena.vb:31

@@ -557,10 +557,11 @@ Public Class CatalogoTests
     Public Sub ErrorMsg_List_DaLosErroresDeLaEmpresa()
         Dim vEmpresa = Empresa_Nueva()
         Escalar("Delete From Error_Msg Where Emp_id = @p0", vEmpresa)
-        For Each vId In {1, 2}
-            Escalar("Insert Into Error_Msg (Error_id, Error_MSG, Emp_id) Values (@p0, 'Falla', @p1)", vId, vEmpresa)
-        Next
         Dim vErrores As New TErrorMsg(Conexion())
+        For Each vMsg In {"Falla 1", "Falla 2"}
+            vErrores.Col = New TRegErrorMsg With {.MSG = vMsg, .Fecha = Now, .Emp_id = vEmpresa}
+            Assert.True(vErrores.Insert(), vErrores.MSG_Error)
+        Next
         Assert.True(vErrores.List(New ParamFilter With {.Empresa = vEmpresa}), vErrores.MSG_Error)
         Assert.Equal(2, vErrores.Data.Tables(0).Rows.Count)
     End Sub

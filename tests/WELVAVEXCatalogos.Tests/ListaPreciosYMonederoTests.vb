@@ -162,6 +162,7 @@ Public Class ListaPreciosYMonederoTests
         vDetalle.Col = New TRegMonederoCobroAdministrativoDetalle With {.Emp_id = vEmpresa, .Cobro_Id = 1, .Monedero_Id = 2}
         Assert.True(vDetalle.Modify(), vDetalle.MSG_Error)
         Assert.True(CDate(Escalar("Select Fec_Actualizacion From Monedero_Cobro_Administrativo_Detalle Where Emp_Id = @p0", vEmpresa)) > #1/1/2020#)
+        Assert.Equal(2, Assert.Single(vDetalle.Lista(Nothing)).Monedero_Id)
     End Sub
 
     <Fact>
