@@ -291,6 +291,7 @@ Public Class TEcoArticuloSustituto
             If Qry_Sustituto.Open Then
                 If Qry_Sustituto.RowCount > 0 Then
                     For Each D As DataRow In Qry_Sustituto.Data.Rows
+                        If Sustitutos <> "" Then Sustitutos = Sustitutos & ","
                         Sustitutos = Sustitutos & D("Sustituto_Id")
                     Next
                 Else
@@ -314,7 +315,7 @@ Public Class TEcoArticuloSustituto
             Qry.From(New TFrom("Eco_Articulo", "C", True))
             Qry.From(New TFrom("Eco_Categoria_Articulo", "D", True))
 
-            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("A", "Emp_Id"))
+            Qry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             Qry.Where(New TField("A", "Sustituto_Id"), OperadoresFiltros.Igual, New TField("B", "Sustituto_Id"))
             Qry.Where(New TField("B", "Articulo_Id"), OperadoresFiltros.Igual, New TField("C", "Articulo_Id"))
             Qry.Where(New TField("C", "Categoria_Id"), OperadoresFiltros.Igual, New TField("D", "Categoria_Id"))

@@ -53,4 +53,31 @@ Public Class ImagenSucursalYGastoEnvioTests
 
         Assert.Equal(0, CInt(Escalar("Select Count(*) From Eco_Gasto_Envio_X_Nivel Where Emp_Id = @p0", vEmpresa)))
     End Sub
+    ''' <summary>A product in two substitute groups gets the other products of both groups as its substitutes.</summary>
+    <Fact>
+    Public Sub ArticuloSustituto_ConsultarSustitutosPorArticulo_LeeTodosSusGrupos()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vBase = "S" & vEmpresa
+        For Each vOtro In {"Y", "Z"}
+            Escalar("Insert Into Eco_Articulo (Emp_Id, Articulo_Id, Articulo_Nombre, Categoria_Id, Articulo_Precio1) Values (@p0, @p1, @p1, @p0, 10)", vEmpresa, vBase & vOtro)
+        Next
+        Escalar("Insert Into Eco_Categoria_Articulo (Emp_Id, Categoria_Id, Categoria_Nombre) Values (@p0, @p0, 'Sustitutos')", vEmpresa)
+        For Each vOtro In {"Y", "Z"}
+            Dim vGrupo As New TEcoArticuloSustituto(Conexion())
+            vGrupo.Col = New TRegEcoArticuloSustituto With {.Emp_Id = vEmpresa, .Nombre = "Grupo " & vOtro, .Estado = "SI", .Articulo_Id = vBase & "X"}
+            Assert.True(vGrupo.Insert(), vGrupo.MSG_Error)
+            Dim vDetalle As New TEcoArticuloSustutitoDetalle(Conexion())
+            vDetalle.Col.Emp_Id = vEmpresa
+            vDetalle.Col.Sustituto_Id = vGrupo.Col.Sustituto_Id
+            vDetalle.Col.Articulo_Id = vBase & vOtro
+            Assert.True(vDetalle.Insert(), vDetalle.MSG_Error)
+        Next
+
+        Dim vSustituto As New TEcoArticuloSustituto(Conexion())
+        vSustituto.Col = New TRegEcoArticuloSustituto With {.Emp_Id = vEmpresa, .Articulo_Id = vBase & "X"}
+        Dim vLista = vSustituto.Consultar_Sustitutos_Por_Articulo(1)
+
+        Assert.NotNull(vLista)
+        Assert.Equal({vBase & "Y", vBase & "Z"}, vLista.Select(Function(r) r.Articulo_Id).OrderBy(Function(a) a).ToArray())
+    End Sub
 End Class
