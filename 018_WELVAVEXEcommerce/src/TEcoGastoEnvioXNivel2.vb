@@ -47,14 +47,16 @@ Public Class TEcoGastoEnvioXNivel2
         Try
             Dim QueryT As New WELVAVEX.AccesoDatos.TUpdate(_Transaccion.Conexion)
             QueryT.Table = "Eco_Gasto_Envio_X_Nivel2"
-            ' Gasto_Id is also in the filter, so this writes back the value it matched on.
+            ' All four key columns are also in the filter, so this writes back the values it matched on.
             QueryT.SetValue("Gasto_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
             QueryT.SetValue("Nivel1_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_Id))
             QueryT.SetValue("Nivel2_Id", New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_Id))
-            ' The filter is company and rule only, so every zone row of that rule receives these
-            ' Nivel1_Id and Nivel2_Id values.
+            ' All four key columns are matched, as in Remove, so only one zone row of the rule is
+            ' touched.
             QueryT.Where(New WELVAVEX.AccesoDatos.TField("Emp_id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Emp_Id))
             QueryT.Where(New WELVAVEX.AccesoDatos.TField("Gasto_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Gasto_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel1_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel1_Id))
+            QueryT.Where(New WELVAVEX.AccesoDatos.TField("Nivel2_Id"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nivel2_Id))
             If QueryT.Execute Then
                 Return True
             Else

@@ -80,4 +80,22 @@ Public Class ImagenSucursalYGastoEnvioTests
         Assert.NotNull(vLista)
         Assert.Equal({vBase & "Y", vBase & "Z"}, vLista.Select(Function(r) r.Articulo_Id).OrderBy(Function(a) a).ToArray())
     End Sub
+
+    ''' <summary>Modifying one zone row of a shipping rule leaves the rule's other zone rows as they were.</summary>
+    <Fact>
+    Public Sub GastoEnvioXNivel2_Modify_CambiaSoloSuFila()
+        Dim vEmpresa = Empresa_Nueva()
+        For Each vNivel In {1, 2}
+            Dim vNuevo As New TEcoGastoEnvioXNivel2(Conexion())
+            vNuevo.Col = New TRegEcoGastoEnvioXNivel2 With {.Emp_Id = vEmpresa, .Gasto_Id = 7, .Nivel1_Id = vNivel, .Nivel2_Id = vNivel * 10}
+            Assert.True(vNuevo.Insert(), vNuevo.MSG_Error)
+        Next
+
+        Dim vGasto As New TEcoGastoEnvioXNivel2(Conexion())
+        vGasto.Col = New TRegEcoGastoEnvioXNivel2 With {.Emp_Id = vEmpresa, .Gasto_Id = 7, .Nivel1_Id = 1, .Nivel2_Id = 10}
+        Assert.True(vGasto.Modify(), vGasto.MSG_Error)
+
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Eco_Gasto_Envio_X_Nivel2 Where Emp_Id = @p0 And Gasto_Id = 7 And Nivel1_Id = 1 And Nivel2_Id = 10", vEmpresa)))
+        Assert.Equal(1, CInt(Escalar("Select Count(*) From Eco_Gasto_Envio_X_Nivel2 Where Emp_Id = @p0 And Gasto_Id = 7 And Nivel1_Id = 2 And Nivel2_Id = 20", vEmpresa)))
+    End Sub
 End Class
