@@ -230,9 +230,8 @@ Partial Public Class TFactura
         Dim True_ As Boolean = False
         Dim Tabla_FormaPago As String = ""
         Try
-            ' _enTicket is reset first because ReImprimir only ever sets it to True. Without the
-            ' reset, a value left over from an earlier call could pick the ticket tables for an
-            ' invoice.
+            ' _enTicket is reset first. ReImprimir sets it only when it finds a header, so
+            ' without the reset a value left over from an earlier call would remain.
             _enTicket = False
             If ReImprimir() Then
                 ' Payment methods are reloaded only for invoices and for credit notes of class 2
@@ -312,8 +311,8 @@ Partial Public Class TFactura
                 Tabla_Convenio = "Ticket_Detalle_Convenio"
                 Tabla_DescLaboratorios = "Ticket_Detalle_Laboratorio_Descuento"
                 True_ = True
-                ' _enTicket is set only in the ticket branch. Reimprimir_ConTipo and the tax
-                ' subtotal loader read it to choose table names.
+                ' _enTicket is True in the ticket branch and False in the invoice branch.
+                ' Reimprimir_ConTipo and the tax subtotal loader read it to choose table names.
                 _enTicket = True
             Else
                 If Consulta_Encabezado("Factura_Encabezado") Then
@@ -328,6 +327,7 @@ Partial Public Class TFactura
                     Tabla_Convenio = "Factura_Detalle_Convenio"
                     Tabla_DescLaboratorios = "Factura_Detalle_Laboratorio_Descuento"
                     True_ = True
+                    _enTicket = False
                 End If
             End If
             ' Each loader runs only after a header was found. A thrown error skips the remaining

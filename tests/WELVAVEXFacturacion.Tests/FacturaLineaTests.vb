@@ -124,4 +124,55 @@ Public Class FacturaLineaTests
         Assert.Equal(vNombre, CStr(vDescuentos.Rows(0)("Laboratorio_Nombre")))
     End Sub
 
+    ' A sale pTabla ("Ticket" or "Factura") pFactura of company pEmpresa at branch 1, till 2: one line of 2 x 50 with its
+    ' 13 % tax; the header's other columns hold 0, "" or today, as a saved sale has them.
+    Private Shared Sub Documento(pEmpresa As Integer, pTabla As String, pFactura As Long)
+        Escalar("Insert Into " & pTabla & "_Encabezado (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id) Values (@p0, 1, 1, 2, @p1)", pEmpresa, pFactura)
+        Dim vEncabezado As New DataTable()
+        Using vAdaptador As New SqlDataAdapter("Select * From " & pTabla & "_Encabezado Where Emp_Id = @p0 And Factura_Id = @p1", Cadena)
+            vAdaptador.SelectCommand.Parameters.AddWithValue("@p0", pEmpresa)
+            vAdaptador.SelectCommand.Parameters.AddWithValue("@p1", pFactura)
+            vAdaptador.Fill(vEncabezado)
+        End Using
+        For Each vColumna As DataColumn In vEncabezado.Columns
+            If IsDBNull(vEncabezado.Rows(0)(vColumna)) Then
+                Dim vValor As Object = 0
+                If vColumna.DataType Is GetType(String) Then vValor = ""
+                If vColumna.DataType Is GetType(DateTime) Then vValor = Today
+                If vColumna.DataType Is GetType(Guid) Then vValor = Guid.Empty
+                Escalar("Update " & pTabla & "_Encabezado Set " & vColumna.ColumnName & " = @p2 Where Emp_Id = @p0 And Factura_Id = @p1", pEmpresa, pFactura, vValor)
+            End If
+        Next
+        Escalar("Insert Into " & pTabla & "_Detalle (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Precio_Unitario, Detalle_Descuento_Monto, Detalle_Impuesto_Monto, Detalle_Impuesto_Porc) " &
+                "Values (@p0, 1, 1, 2, @p1, 1, 'A1', 2, 50, 0, 6.5, 13)", pEmpresa, pFactura)
+        Escalar("Insert Into " & pTabla & "_Detalle_Impuestos (Emp_Id, TipoDoc_Id, Suc_Id, Caja_Id, Factura_Id, Detalle_Id, Articulo_Id, Impuesto_Id, Impuesto_Porc, Impuesto_Porc_Original, Impuesto_Porc_Exoneracion) " &
+                "Values (@p0, 1, 1, 2, @p1, 1, 'A1', 1, 13, 13, 0)", pEmpresa, pFactura)
+    End Sub
+
+    ' Reprinting an invoice after a ticket on the same object reads the invoice's taxes: the 13 % tax has the
+    ' invoice's subtotal of 2 x 50.
+    <Fact>
+    Public Sub ReImprimir_FacturaTrasTiquete_SubtotalDelImpuestoDeLaFactura()
+        Dim vEmpresa = Empresa()
+        For Each vTabla In {"Ticket_Encabezado", "Ticket_Detalle", "Ticket_Detalle_Impuestos", "Factura_Encabezado", "Factura_Detalle", "Factura_Detalle_Impuestos", "Impuesto_Sucursal", "Parametro"}
+            Escalar("Delete From " & vTabla & " Where Emp_Id = @p0", vEmpresa)
+        Next
+        Escalar("Insert Into Parametro (Emp_Id, Parametro_Nombre, Parametro_Valor) Values (@p0, 'Formato_Pais', '1')", vEmpresa)
+        Escalar("Insert Into Impuesto_Sucursal (Emp_id, Impuesto_id, Suc_Id, Impuesto_Aplica_Venta, Impuesto_Porcentaje) Values (@p0, 1, 1, 1, 13)", vEmpresa)
+        Documento(vEmpresa, "Ticket", 1)
+        Documento(vEmpresa, "Factura", 2)
+        Dim vFactura As New TFactura(Conexion())
+        For Each vNumero In {1L, 2L}
+            vFactura.Col.Emp_Id = vEmpresa
+            vFactura.Col.TipoDoc_id = 1
+            vFactura.Col.Suc_Id = 1
+            vFactura.Col.Caja_Id = 2
+            vFactura.Col.Factura_Id = vNumero
+            Assert.True(vFactura.ReImprimir(), vFactura.MSG_Error)
+        Next
+        Assert.True(vFactura.Col.Detalle.Tables.Contains("Impuesto_Subtotal"), vFactura.MSG_Error)
+        Dim vSubtotal = vFactura.Col.Detalle.Tables("Impuesto_Subtotal").Rows.Cast(Of DataRow)().Single()
+        Assert.Equal(100.0, CDbl(vSubtotal("Subtotal")), 6)
+    End Sub
+
 End Class
