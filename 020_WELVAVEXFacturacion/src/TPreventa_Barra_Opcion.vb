@@ -59,6 +59,7 @@ Public Class TPreventa_Barra_Opcion
             Upd.SetValue("ImageIndex", New WELVAVEX.AccesoDatos.TValue(_Cols.ImageIndex))
             Upd.SetValue("ToolTip", New WELVAVEX.AccesoDatos.TValue(_Cols.ToolTip))
             Upd.SetValue("PBO_Fec_Actualizacion", New WELVAVEX.AccesoDatos.TValue(Now))
+            Upd.Where(New WELVAVEX.AccesoDatos.TField("Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nombre))
             If Upd.Execute Then
                 Return True
             Else
@@ -77,7 +78,7 @@ Public Class TPreventa_Barra_Opcion
         Try
             Dim Del As New WELVAVEX.AccesoDatos.TDelete(_Transaccion.Conexion)
             Del.Table = "PV_Preventa_Barra_Opcion"
-
+            Del.Where(New WELVAVEX.AccesoDatos.TField("Nombre"), WELVAVEX.AccesoDatos.OperadoresFiltros.Igual, New WELVAVEX.AccesoDatos.TValue(_Cols.Nombre))
             If Del.Execute Then
                 Return True
             Else

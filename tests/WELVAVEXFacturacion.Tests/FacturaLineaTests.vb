@@ -175,4 +175,24 @@ Public Class FacturaLineaTests
         Assert.Equal(100.0, CDbl(vSubtotal("Subtotal")), 6)
     End Sub
 
+    ' Removing one option of the pre-sale bar leaves the bar's other option.
+    <Fact>
+    Public Sub PreventaBarraOpcion_Remove_BorraSoloLaOpcion()
+        Dim vBarra = "B" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        For Each vNombre In {vBarra & "A", vBarra & "B"}
+            Dim vNueva As New TPreventa_Barra_Opcion(Conexion())
+            vNueva.Col.Nombre = vNombre
+            vNueva.Col.FX = "F1"
+            vNueva.Col.Barra = vBarra
+            vNueva.Col.Texto = vNombre
+            vNueva.Col.ImageIndex = "0"
+            vNueva.Col.ToolTip = ""
+            Assert.True(vNueva.Insert(), vNueva.MSG_Error)
+        Next
+        Dim vOpcion As New TPreventa_Barra_Opcion(Conexion())
+        vOpcion.Col.Nombre = vBarra & "A"
+        Assert.True(vOpcion.Remove(), vOpcion.MSG_Error)
+        Assert.Equal(vBarra & "B", CStr(Escalar("Select Nombre From PV_Preventa_Barra_Opcion Where Barra = @p0", vBarra)))
+    End Sub
+
 End Class
