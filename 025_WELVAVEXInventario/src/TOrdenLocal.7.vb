@@ -126,15 +126,15 @@ Partial Public Class TOrdenLocal
 
     ''' <summary>
     ''' Adds a table named "Transito" with one column "Pendiente" to _Data. Per line it computes
-    ''' (Cantidad - Bonifica) + (Recibido - Recibido_Bonifica) + Cancelado and sums that over
-    ''' all lines of the order. For example, 10, 2, 5, 1, 0 gives 8 + 4 + 0 = 12.
+    ''' (Cantidad - Recibido) + (Bonifica - Recibido_Bonifica) - Cancelado and sums that over
+    ''' all lines of the order. For example, 10, 2, 5, 1, 0 gives 5 + 1 - 0 = 6.
     ''' </summary>
     Public Function Devuelve_Cantidad_Pendiente() As Boolean
         Try
             Dim mQry As New TQuery(_Transaccion.Conexion)
-            Dim EXP_1 As New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Resta, New TField("A", "Detalle_Bonifica"))
-            Dim EXP_2 As New TExpOperation(New TField("A", "Detalle_Recibido"), OperacionExp.Resta, New TField("A", "Detalle_Recibido_Bonifica"))
-            Dim Exp_3 As New TExpOperation(New TExpOperation(EXP_1, OperacionExp.Suma, EXP_2), OperacionExp.Suma, New TField("A", "Detalle_Cancelado"))
+            Dim EXP_1 As New TExpOperation(New TField("A", "Detalle_Cantidad"), OperacionExp.Resta, New TField("A", "Detalle_Recibido"))
+            Dim EXP_2 As New TExpOperation(New TField("A", "Detalle_Bonifica"), OperacionExp.Resta, New TField("A", "Detalle_Recibido_Bonifica"))
+            Dim Exp_3 As New TExpOperation(New TExpOperation(EXP_1, OperacionExp.Suma, EXP_2), OperacionExp.Resta, New TField("A", "Detalle_Cancelado"))
             mQry.Selected(New TSum(Exp_3, "Pendiente"))
             mQry.From(New TFrom("Orden_Local_Detalle", "A", True))
             mQry.Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Emp_Id))

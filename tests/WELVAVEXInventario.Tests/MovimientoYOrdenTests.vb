@@ -127,4 +127,19 @@ Public Class MovimientoYOrdenTests
         Assert.True(vLinea.Scanea(False), vLinea.Col.MsgError)
         Assert.Equal(13.0, CDbl(vLinea.Col.Porc_Impuesto))
     End Sub
+    <Fact>
+    Public Sub OrdenLocal_CantidadPendiente_RestaLoRecibidoYLoCancelado()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vOrdenId = New Random().Next(100000, 999999)
+        ' 10 ordered plus 2 bonus; 4 and 1 of them received and 1 cancelled: 5 + 1 still pending.
+        Escalar("Insert Into Orden_Local_Detalle (Emp_Id, Suc_Id, Orden_Id, Detalle_Id, Articulo_Id, Detalle_Cantidad, Detalle_Bonifica, Detalle_Recibido, " &
+                "Detalle_Recibido_Bonifica, Detalle_Cancelado, Detalle_Estado) Values (@p0, 1, @p1, 1, 'P88', 10, 2, 4, 1, 1, 'AP')", vEmpresa, vOrdenId)
+
+        Dim vOrden As New TOrdenLocal(Conexion())
+        vOrden.Col.Emp_Id = vEmpresa
+        vOrden.Col.Suc_Id = 1
+        vOrden.Col.Orden_Id = vOrdenId
+        Assert.True(vOrden.Devuelve_Cantidad_Pendiente(), vOrden.MSG_Error)
+        Assert.Equal(6.0, CDbl(vOrden.Data.Tables("Transito").Rows(0)("Pendiente")))
+    End Sub
 End Class
