@@ -217,11 +217,8 @@ Partial Public Class TPedido
                 ' Validar que no se sobreescriba el usuario que hace la consulta para hacerlo pasar por el usuario que hizo la copia
                 sent.SetValue("Pedido_Usuario_Crea", New TValue(dr("Pedido_Usuario_Crea")))
             End If
-            ' The creation date is reset to the current time on every update, not only when the
-            ' order is inserted.
-            sent.SetValue("Pedido_Fecha_Crea", New TValue(Now))
-            ' Pedido_Tipo, Pedido_PreFactura, Pedido_Fecha_Aplica, Prov_Id and Agencia_Id are
-            ' written only on insert. This update leaves them as stored.
+            ' Pedido_Tipo, Pedido_PreFactura, Pedido_Fecha_Crea, Pedido_Fecha_Aplica, Prov_Id and
+            ' Agencia_Id are written only on insert. This update leaves them as stored.
             sent.SetValue("Pedido_Usuario_Aplica", New TValue(dr("Pedido_Usuario_Aplica")))
             sent.SetValue("Pedido_Fecha_Anula", New TValue(dr("Pedido_Fecha_Anula")))
             sent.SetValue("Pedido_Usuario_Anula", New TValue(dr("Pedido_Usuario_Anula")))

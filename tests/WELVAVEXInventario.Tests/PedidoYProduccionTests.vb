@@ -195,4 +195,47 @@ Public Class PedidoYProduccionTests
         Assert.Equal(-3.0, CDbl(Escalar("Select Cantidad_Reclamo From Inv_Reclamo Where Emp_Id = @p0 And Detalle_Id = 1", vEmpresa)))
         Assert.Equal(-2.0, CDbl(Escalar("Select Cantidad_Reclamo From Inv_Reclamo Where Emp_Id = @p0 And Detalle_Id = 2", vEmpresa)))
     End Sub
+    <Fact>
+    Public Sub Pedido_Modify_ConservaLaFechaDeCreacion()
+        Dim vEmpresa = Empresa_Nueva()
+        Dim vPedidoId = New Random().Next(100000, 999999)
+        Dim vCreado As New Date(2030, 5, 4, 9, 30, 0)
+        Escalar("Insert Into Pedido_Encabezado (Emp_Id, Suc_Id, Pedido_Id, CEDI_Id, Bodega_Cedi, Pedido_Estado, Pedido_Usuario_Crea, Pedido_Fecha_Crea) " &
+                "Values (@p0, 1, @p1, 2, 3, 'GU', 7, @p2)", vEmpresa, vPedidoId, vCreado)
+
+        ' The order as the screen sends it back for a change: header and one line.
+        Dim vFecha As New Date(2030, 5, 6)
+        Dim vValores As New Dictionary(Of String, Object) From {
+            {"Emp_Id", vEmpresa}, {"Suc_Id", 1}, {"Pedido_Id", vPedidoId}, {"CEDI_Id", 2}, {"Cliente_Id", 0}, {"Bodega_Cedi", 3}, {"Pedido_Costo_Bruto", 12.0},
+            {"Pedido_Descuento", 0.0}, {"Pedido_Impuesto", 0.0}, {"Pedido_Costo_Neto", 12.0}, {"Pedido_Estado", "GU"}, {"Pedido_Usuario_Crea", 7},
+            {"Pedido_Usuario_Aplica", 0}, {"Pedido_Fecha_Anula", vFecha}, {"Pedido_Usuario_Anula", 0}, {"Pedido_Fecha_Prepara", vFecha},
+            {"Pedido_Usuario_Prepara", 0}, {"Pedido_Lineas", 1}, {"Pedido_Cantidad", 3}, {"Pedido_Tipo_Transito", "N"}, {"Pedido_Observacion", "Cambio"},
+            {"Pedido_Sugerido", False}, {"Tipo_PVD", 0}, {"Pedido_Saldo_CEDI", False}}
+        Dim vEncabezado As New DataTable("Encabezado")
+        For Each vValor In vValores
+            vEncabezado.Columns.Add(vValor.Key, vValor.Value.GetType())
+        Next
+        vEncabezado.Rows.Add(vValores.Values.ToArray())
+        vValores = New Dictionary(Of String, Object) From {
+            {"Articulo_Id", "A88"}, {"SubPedido_Id", 0}, {"Detalle_Transito", False}, {"Detalle_Estado", "GU"}, {"Detalle_Fecha", vFecha},
+            {"Sugerido_Original", 0.0}, {"Detalle_Cantidad", 3.0}, {"Detalle_Despachado", 0.0}, {"Detalle_Despachado_Consig", 0.0}, {"Detalle_Despachado_Firme", 0.0},
+            {"Detalle_Precio_Unitario", 4.0}, {"Detalle_Costo_Bruto", 12.0}, {"Detalle_Descuento", 0.0}, {"Detalle_Impuesto", 0.0}, {"Detalle_Costo_Neto", 12.0},
+            {"Sugerido_Diferencia", 0.0}, {"Detalle_Existencia", 0.0}, {"Detalle_Existencia_Cedi", 5.0}, {"Detalle_PromedioVentaDiaria", 0.0},
+            {"Detalle_Cant_Transito", 0.0}, {"Detalle_Cantidad_Minima", 0.0}, {"Detalle_Comprometido", 0.0}, {"Detalle_Factor_Unitario", 1},
+            {"Detalle_Maximo_Existencia", 0.0}, {"Detalle_Minimo_Existencia", 0.0}, {"Detalle_Rotacion_EnDias", 0.0}}
+        Dim vDetalle As New DataTable("Detalle")
+        For Each vValor In vValores
+            vDetalle.Columns.Add(vValor.Key, vValor.Value.GetType())
+        Next
+        vDetalle.Rows.Add(vValores.Values.ToArray())
+        Dim vDatos As New DataSet()
+        vDatos.Tables.Add(vEncabezado)
+        vDatos.Tables.Add(vDetalle)
+
+        Dim vPedido As New TPedido(Conexion())
+        vPedido.Data = vDatos
+        Assert.True(vPedido.Modify(), vPedido.MSG_Error)
+        Assert.Equal("Cambio", Escalar("Select Pedido_Observacion From Pedido_Encabezado Where Emp_Id = @p0 And Pedido_Id = @p1", vEmpresa, vPedidoId))
+        Assert.Equal(vCreado, CDate(Escalar("Select Pedido_Fecha_Crea From Pedido_Encabezado Where Emp_Id = @p0 And Pedido_Id = @p1", vEmpresa, vPedidoId)))
+    End Sub
 End Class
