@@ -390,6 +390,7 @@ namespace WELVAVEX.Planillas
 
                 TStoreProcedure storeProcedureTrans = new TStoreProcedure(this._Transaccion.Conexion);
                 storeProcedureTrans.ResultData = true;
+                storeProcedureTrans.SpName = "PL_Consecutivo";
 
                 if (storeProcedureTrans.Execute())
                 {
