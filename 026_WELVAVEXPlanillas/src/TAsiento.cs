@@ -404,10 +404,12 @@ namespace WELVAVEX.Planillas
 
                 TStoreProcedure Qry = new TStoreProcedure(_Transaccion.Conexion);
                 Qry.ResultData = true;
+                Qry.SpName = "PL_Consecutivo";
                 if (Qry.Execute())
                 {
                     Qry.Data.TableName = "Consecutivo";
-
+                    if (this._Data.Tables.Contains("Consecutivo"))
+                        this._Data.Tables.Remove("Consecutivo");
                     this._Data.Tables.Add(Qry.Data);
                     iResul = Qry.Data.Rows[0].Field<int>(0);
 
