@@ -268,9 +268,12 @@ namespace WELVAVEX.Planillas
 				int num = -1;
 				TStoreProcedure tStoreProcedure = new TStoreProcedure(base._Transaccion.Conexion);
 				tStoreProcedure.ResultData = true;
+				tStoreProcedure.SpName = "PL_Consecutivo";
 				if (tStoreProcedure.Execute())
 				{
 					tStoreProcedure.Data.TableName = "Consecutivo";
+					if (base._Data.Tables.Contains("Consecutivo"))
+						base._Data.Tables.Remove("Consecutivo");
 					base._Data.Tables.Add(tStoreProcedure.Data);
 					// Field<int> requires the column to be int. A procedure that returns no rows
 					// throws here, and the catch turns that into -1.
