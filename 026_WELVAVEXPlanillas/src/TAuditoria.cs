@@ -226,9 +226,12 @@ namespace WELVAVEX.Planillas
 				int num = -1;
 				TStoreProcedure tStoreProcedure = new TStoreProcedure(base._Transaccion.Conexion);
 				tStoreProcedure.ResultData = true;
+				tStoreProcedure.SpName = "PL_Consecutivo";
 				if (tStoreProcedure.Execute())
 				{
 					tStoreProcedure.Data.TableName = "Consecutivo";
+					if (base._Data.Tables.Contains("Consecutivo"))
+						base._Data.Tables.Remove("Consecutivo");
 					base._Data.Tables.Add(tStoreProcedure.Data);
 					num = tStoreProcedure.Data.Rows[0].Field<int>(0);
 				}
