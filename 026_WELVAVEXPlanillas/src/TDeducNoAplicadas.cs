@@ -464,6 +464,7 @@ namespace WELVAVEX.Planillas
                 int Result = -1;
                 TStoreProcedure procedure = new TStoreProcedure(_Transaccion.Conexion);
                 procedure.ResultData = true;
+                procedure.SpName = "PL_Consecutivo";
                 if (procedure.Execute())
                 {
                     procedure.Data.TableName = "Consecutivo";
