@@ -214,4 +214,57 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vQuery.Data.Rows.Cast<DataRow>().Select(r => r.Field<int>("RegistroID")).OrderBy(i => i).Last() > 40000);
         }
     }
+
+    // Next_Identity of the classes that take their number from PL_Consecutivo: each call answers the next number, not -1.
+    public class PlanillasNextIdentityTests
+    {
+        static readonly string Cadena = Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION")
+            ?? "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5";
+
+        static Acceso_Generico Conexion() => new TTransaction(new Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion;
+
+        // Two calls on one instance: both give a number, the second a larger one.
+        static void DosNumeros(Func<int> pNext_Identity)
+        {
+            int vPrimero = pNext_Identity();
+            int vSegundo = pNext_Identity();
+            Assert.True(vPrimero > 0, "primero " + vPrimero);
+            Assert.True(vSegundo > vPrimero, "segundo " + vSegundo + " tras " + vPrimero);
+        }
+
+        [Fact]
+        public void Aguinaldo_Next_Identity_DaElSiguienteNumero()
+        {
+            var vTabla = new TAguinaldo(Conexion());
+            DosNumeros(vTabla.Next_Identity);
+        }
+
+        [Fact]
+        public void Asiento_Next_Identity_DaElSiguienteNumero()
+        {
+            var vTabla = new TAsiento(Conexion());
+            DosNumeros(vTabla.Next_Identity);
+        }
+
+        [Fact]
+        public void Audit_Next_Identity_DaElSiguienteNumero()
+        {
+            var vTabla = new TAudit(Conexion());
+            DosNumeros(vTabla.Next_Identity);
+        }
+
+        [Fact]
+        public void Auditoria_Next_Identity_DaElSiguienteNumero()
+        {
+            var vTabla = new TAuditoria(Conexion());
+            DosNumeros(vTabla.Next_Identity);
+        }
+
+        [Fact]
+        public void DeducNoAplicadas_Next_Identity_DaElSiguienteNumero()
+        {
+            var vTabla = new TDeducNoAplicadas(Conexion());
+            DosNumeros(vTabla.Next_Identity);
+        }
+    }
 }
