@@ -517,10 +517,11 @@ namespace WELVAVEX.Planillas
                 Query.Selected(new TField("A", "Descripcion"));
                 Query.Selected(new TField("A", "Documento"));
                 // A negative amount on a credit line is reported with Credito as false, so it
-                // shows as a debit. A negative amount on a debit line keeps Credito as it is.
+                // shows as a debit. A negative amount on a debit line is reported with Credito as
+                // true, so it shows as a credit.
                 // Together with the Creditos and Debitos columns, this presents every line as a
                 // positive amount on the side it really affects.
-                Query.Selected(new TField("", "CASE WHEN Monto < 0 THEN  CASE WHEN Credito = 1 THEN 'False' ELSE Credito END ELSE Credito END", "Credito") );
+                Query.Selected(new TField("", "CASE WHEN Monto < 0 AND Credito = 1 THEN 'False' WHEN Monto < 0 THEN 'True' ELSE Credito END", "Credito") );
                 Query.Selected(new TField("A", "Monto"));
                 Query.Selected(new TField("A", "Centro_Costo"));
                 Query.Selected(new TField("A", "Mes"));

@@ -267,4 +267,39 @@ namespace WELVAVEX.Planillas.Tests
             DosNumeros(vTabla.Next_Identity);
         }
     }
+
+    // Cases of issue 96 (helper h5): company 2655 is theirs alone.
+    public class PlanillasListadosTests
+    {
+        static readonly string Cadena = Environment.GetEnvironmentVariable("SQLSTANDIN_CONNECTION")
+            ?? "Data Source=127.0.0.1,1433;Initial Catalog=WELVAVEX;User ID=sa;Password=StandIn1;Connect Timeout=5";
+
+        static Acceso_Generico Conexion() => new TTransaction(new Acceso_MSSQLServer(Cadena, TipoBaseDatos.MSSQL)).Conexion;
+
+        static void Borrar(Acceso_Generico pConexion, string pTabla)
+        {
+            var vBorrar = new TDelete(pConexion) { Table = pTabla };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(2655));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+        }
+
+        // A debit line of -120.00 is a credit of 120.00: ListarCredDeb flags it as credit, as it puts the amount under Creditos.
+        [Fact]
+        public void AsientoDeta_ListarCredDeb_DebitoNegativoSeMarcaCredito()
+        {
+            var vConexion = Conexion();
+            Borrar(vConexion, "Pl_AsientoDeta");
+            var vDeta = new TAsientoDeta(vConexion);
+            vDeta.Cols = new TRegAsientoDeta { Empresa = 2655, TipoPlanilla = 1, NumNomina = 1, Mes = 6, Ano = 2024, Linea = 1, Credito = false, Monto = -120m, Descripcion = "", Documento = "" };
+            Assert.True(vDeta.Guardar(), vDeta.MsgError);
+
+            vDeta = new TAsientoDeta(vConexion);
+            vDeta.Cols = new TRegAsientoDeta { Empresa = 2655, TipoPlanilla = 1, NumNomina = 1, Mes = 6, Ano = 2024 };
+            Assert.True(vDeta.ListarCredDeb(), vDeta.MsgError);
+            TRegAsientoDeta vLinea = Assert.Single(vDeta.ColsList);
+            Assert.Equal(120m, vLinea.Creditos);
+            Assert.Equal(0m, vLinea.Debitos);
+            Assert.True(vLinea.Credito);
+        }
+    }
 }
