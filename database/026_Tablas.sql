@@ -402,7 +402,7 @@ CREATE TABLE RM_Control_Entradas_Encabezado (
     Fecha_AplicaPL datetime NULL,
     NominaAplicaPL int NULL,
     Usuario_AplicaPL varchar(200) NULL,
-    ID int NULL,
+    ID bigint IDENTITY(1,1) NOT NULL,
     Empresa int NULL,
     Sucursal int NULL,
     Empleado int NULL

@@ -194,7 +194,7 @@ namespace WELVAVEX.Planillas
                 query.Selected(new TValue("", "NomCompleto"));
                 query.Selected(new TValue(0, "TipoPlanilla"));
                 query.Selected(new TValue("", "SucNombre"));
-                query.Selected(new TValue(0, "SalHora"));
+                query.Selected(new TValue(0.0m, "SalHora"));
 
                 query.From(new TFrom("RM_Control_Entradas_Encabezado", "A", true));
                 query.Where(new TField("A", "ID"), OperadoresFiltros.Igual, new TValue(Cols.ID));
@@ -290,6 +290,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
+                ColsList.Clear();
                 TQuery query = new TQuery(this._Transaccion.Conexion);
                 query.Selected(new TField("A", "ID"));
                 query.Selected(new TField("A", "Empresa"));
@@ -314,7 +315,7 @@ namespace WELVAVEX.Planillas
                 query.Selected(new TValue("", "NomCompleto"));
                 query.Selected(new TValue(0, "TipoPlanilla"));
                 query.Selected(new TValue("", "SucNombre"));
-                query.Selected(new TValue(0, "SalHora"));
+                query.Selected(new TValue(0.0m, "SalHora"));
 
                 query.From(new TFrom("RM_Control_Entradas_Encabezado", "A", true));
 
@@ -378,6 +379,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
+                ColsList.Clear();
                 TJoin Empleados = new TJoin(TTipoJoin.Left, "PL_Empleados", "B");
                 Empleados.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("A", "Empresa"));
                 Empleados.Where(new TField("B", "Empleado"), OperadoresFiltros.Igual, new TField("A", "Empleado"));
@@ -494,8 +496,7 @@ namespace WELVAVEX.Planillas
                 // Record_Col returns its own.
                 TRegControlEntradasEncabezado Cols = new TRegControlEntradasEncabezado();
                 Cols = Record_Col(item);
-                // ColsList is never cleared here, so repeated Listar or ListarEmpleado calls on
-                // one instance append to earlier results.
+                // Listar and ListarEmpleado empty ColsList first, so it holds only this call's rows.
                 ColsList.Add(Cols);
             }
         }

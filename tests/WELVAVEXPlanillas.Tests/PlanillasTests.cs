@@ -301,5 +301,21 @@ namespace WELVAVEX.Planillas.Tests
             Assert.Equal(0m, vLinea.Debitos);
             Assert.True(vLinea.Credito);
         }
+
+        // Listing twice on one instance (a screen refresh) gives the rows once, not twice.
+        [Fact]
+        public void ControlEntradasEncabezado_ListarDosVeces_NoDuplica()
+        {
+            var vConexion = Conexion();
+            Borrar(vConexion, "RM_Control_Entradas_Encabezado");
+            var vEncabezado = new TControlEntradasEncabezado(vConexion);
+            vEncabezado.Cols = new TRegControlEntradasEncabezado { Empresa = 2655, Sucursal = 1, Empleado = 26551, Estado = "P" };
+            Assert.True(vEncabezado.Guardar(), vEncabezado.MsgError);
+
+            var vFiltro = new ParamFilter { Empresa = 2655 };
+            Assert.True(vEncabezado.Listar(vFiltro), vEncabezado.MsgError);
+            Assert.True(vEncabezado.Listar(vFiltro), vEncabezado.MsgError);
+            Assert.Single(vEncabezado.ColsList);
+        }
     }
 }
