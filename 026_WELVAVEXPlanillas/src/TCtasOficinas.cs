@@ -355,7 +355,7 @@ namespace WELVAVEX.Planillas
 
                 // A mapping row must match the office on all five key parts, and the item on Tipo
                 // and Id (stored as Ingreso).
-                TJoin Join3 = new TJoin(TTipoJoin.Inner, "Pl_CtasOficinas", "B");
+                TJoin Join3 = new TJoin(TTipoJoin.Left, "Pl_CtasOficinas", "B");
                 Join3.Where(new TField("B", "Empresa"), OperadoresFiltros.Igual, new TField("C", "Empresa"));
                 Join3.Where(new TField("B", "Area"), OperadoresFiltros.Igual, new TField("C", "Area"));
                 Join3.Where(new TField("B", "Depto"), OperadoresFiltros.Igual, new TField("C", "Depto"));
@@ -364,11 +364,11 @@ namespace WELVAVEX.Planillas
                 Join3.Where(new TField("B", "Tipo"), OperadoresFiltros.Igual, new TField("I", "Tipo"));
                 Join3.Where(new TField("B", "Ingreso"), OperadoresFiltros.Igual, new TField("I", "Id"));
 
-                TJoin Join4 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "D");
+                TJoin Join4 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "D");
                 Join4.Where(new TField("D", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join4.Where(new TField("D", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo"));
 
-                TJoin Join5 = new TJoin(TTipoJoin.Inner, "Catalogo", "E");
+                TJoin Join5 = new TJoin(TTipoJoin.Left, "Catalogo", "E");
                 Join5.Where(new TField("E", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join5.Where(new TField("E", "ID"), OperadoresFiltros.Igual, new TField("B", "CtaContable"));
 
@@ -378,19 +378,19 @@ namespace WELVAVEX.Planillas
                 Join6.Where(new TField("F", "Empresa"), OperadoresFiltros.Igual, new TField("I", "Empresa"));
                 Join6.Where(new TField("F", "ID"), OperadoresFiltros.Igual, new TField("I", "CtaContable"));
 
-                TJoin Join7 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "G");
+                TJoin Join7 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "G");
                 Join7.Where(new TField("G", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join7.Where(new TField("G", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo2"));
 
-                TJoin Join8 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "H");
+                TJoin Join8 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "H");
                 Join8.Where(new TField("H", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join8.Where(new TField("H", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo3"));
 
-                TJoin Join9 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "J");
+                TJoin Join9 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "J");
                 Join9.Where(new TField("J", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join9.Where(new TField("J", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo4"));
 
-                TJoin Join10 = new TJoin(TTipoJoin.Inner, "Catalogo_Centro_Costo", "K");
+                TJoin Join10 = new TJoin(TTipoJoin.Left, "Catalogo_Centro_Costo", "K");
                 Join10.Where(new TField("K", "Empresa"), OperadoresFiltros.Igual, new TField("B", "Empresa"));
                 Join10.Where(new TField("K", "ID"), OperadoresFiltros.Igual, new TField("B", "Centro_Costo5"));
 

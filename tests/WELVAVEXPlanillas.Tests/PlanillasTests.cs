@@ -317,5 +317,61 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vEncabezado.Listar(vFiltro), vEncabezado.MsgError);
             Assert.Single(vEncabezado.ColsList);
         }
+
+        // An office with one mapped item and one without a mapping lists both; the unmapped one with -1 and the item's own account.
+        [Fact]
+        public void CtasOficinas_ListarContables_IncluyeConceptoSinCuentaDeOficina()
+        {
+            var vConexion = Conexion();
+            foreach (string vTabla in new[] { "Pl_CtasOficinas", "PL_Oficinas", "PL_Ingresos_Deducciones", "Catalogo", "Catalogo_Centro_Costo" })
+                Borrar(vConexion, vTabla);
+            var vCuenta = new TInsert(vConexion) { Table = "Catalogo" };
+            vCuenta.Into("Empresa", new TValue(2655));
+            vCuenta.Into("Cuenta", new TValue("2655-01"));
+            vCuenta.Into("Nombre", new TValue("Salarios 2655"));
+            Assert.True(vCuenta.Execute(), vCuenta.MSG_Error);
+            var vQuery = new TQuery(vConexion);
+            vQuery.Selected(new TField("A", "id"));
+            vQuery.From(new TFrom("Catalogo", "A", true));
+            vQuery.Where(new TField("A", "Empresa"), OperadoresFiltros.Igual, new TValue(2655));
+            Assert.True(vQuery.Open(), vQuery.MSG_Error);
+            int vCtaId = vQuery.Data.Rows[0].Field<int>("id");
+            var vCentro = new TInsert(vConexion) { Table = "Catalogo_Centro_Costo" };
+            vCentro.Into("Empresa", new TValue(2655));
+            vCentro.Into("ID", new TValue(7));
+            vCentro.Into("Centro_Costo", new TValue("CC7"));
+            vCentro.Into("Nombre", new TValue("Centro 7"));
+            Assert.True(vCentro.Execute(), vCentro.MSG_Error);
+            var vOficina = new TInsert(vConexion) { Table = "PL_Oficinas" };
+            vOficina.Into("Empresa", new TValue(2655));
+            vOficina.Into("Area", new TValue(1));
+            vOficina.Into("Depto", new TValue(1));
+            vOficina.Into("Seccion", new TValue(1));
+            vOficina.Into("id", new TValue(1));
+            Assert.True(vOficina.Execute(), vOficina.MSG_Error);
+            foreach (int vId in new[] { 1, 2 })
+            {
+                var vConcepto = new TInsert(vConexion) { Table = "PL_Ingresos_Deducciones" };
+                vConcepto.Into("Empresa", new TValue(2655));
+                vConcepto.Into("Id", new TValue(vId));
+                vConcepto.Into("Tipo", new TValue("I"));
+                vConcepto.Into("Nombre", new TValue("Concepto " + vId));
+                vConcepto.Into("CtaContable", new TValue(vCtaId));
+                Assert.True(vConcepto.Execute(), vConcepto.MSG_Error);
+            }
+            var vCtas = new TCtasOficinas(vConexion);
+            vCtas.Cols = new TRegCtasOficinas { Empresa = 2655, Area = 1, Depto = 1, Seccion = 1, Oficina = 1, Ingreso = 1, Tipo = "I", CtaContable = vCtaId, Centro_Costo = 7, Usuario_Modifica = "" };
+            Assert.True(vCtas.Guardar(), vCtas.MsgError);
+
+            vCtas = new TCtasOficinas(vConexion);
+            vCtas.Cols = new TRegCtasOficinas { Empresa = 2655, Area = 1, Depto = 1, Seccion = 1, Oficina = 1, Tipo = "I" };
+            Assert.True(vCtas.Listar_CtasOficinasContables(), vCtas.MsgError);
+            Assert.Equal(new[] { 1, 2 }, vCtas.ColsList.Select(c => c.Ingreso).OrderBy(i => i));
+            TRegCtasOficinas vSinCuenta = vCtas.ColsList.Single(c => c.Ingreso == 2);
+            Assert.Equal(-1, vSinCuenta.CtaContable);
+            Assert.Equal(-1, vSinCuenta.DebeGuardar);
+            Assert.Equal("2655-01", vSinCuenta.CtaContableStr);
+            Assert.Equal("CC7", vCtas.ColsList.Single(c => c.Ingreso == 1).Centro_CostoStr);
+        }
     }
 }
