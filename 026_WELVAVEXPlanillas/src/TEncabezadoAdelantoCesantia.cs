@@ -314,10 +314,8 @@ namespace WELVAVEX.Planillas
                     Sql.Where(new TField("A", "Fecha_Ejecucion"), OperadoresFiltros.Igual, new TValue(pParam.Fecha));
                 }
 
-                // Whether the Estado filter applies depends on EstadoHoras being non-empty, yet
-                // the value compared is pParam.Estado. The non-short-circuit & evaluates both
-                // sides.
-                if (pParam.EstadoHoras != null & pParam.EstadoHoras != "")
+                // A null or empty Estado applies no state filter.
+                if (pParam.Estado != null && pParam.Estado != "")
                 {
                     Sql.Where(new TField("A", "Estado"), OperadoresFiltros.Igual, new TValue(pParam.Estado));
                 }

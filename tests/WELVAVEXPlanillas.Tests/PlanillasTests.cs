@@ -373,5 +373,23 @@ namespace WELVAVEX.Planillas.Tests
             Assert.Equal("2655-01", vSinCuenta.CtaContableStr);
             Assert.Equal("CC7", vCtas.ColsList.Single(c => c.Ingreso == 1).Centro_CostoStr);
         }
+
+        // Filtering the severance-advance headers by Estado returns only the headers in that state.
+        [Fact]
+        public void EncabezadoAdelantoCesantia_Listar_FiltraPorEstado()
+        {
+            var vConexion = Conexion();
+            Borrar(vConexion, "Pl_Encabezado_AdelantoCesantia");
+            var vEncabezado = new TEncabezadoAdelantoCesantia(vConexion);
+            foreach (var (vId, vEstado) in new[] { (1, "P"), (2, "A") })
+            {
+                vEncabezado.Cols = new TRegEncabezadoAdelantoCesantia { Id = vId, Empresa = 2655, TipoPlanilla = 1, Fecha_Ejecucion = new DateTime(2024, 6, 30), Estado = vEstado, Usuario_Modifica = "" };
+                Assert.True(vEncabezado.Guardar(), vEncabezado.MsgError);
+            }
+
+            vEncabezado = new TEncabezadoAdelantoCesantia(vConexion);
+            Assert.True(vEncabezado.Listar(new ParamFilter { Empresa = 2655, Fecha = new DateTime(1900, 1, 1), Estado = "A" }), vEncabezado.MsgError);
+            Assert.Equal(new[] { 2 }, vEncabezado.ColsList.Select(c => c.Id));
+        }
     }
 }
