@@ -36,10 +36,10 @@ Public Class TRepSeg_BitacoraGeneral
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Param.Modulo_id))
 
-            ' Both bounds are inclusive. The column is turned into ddsMMsyyyy text, so
-            ' Fecha_Inicio and Fecha_Fin must use that same format.
-            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            ' Both days are inclusive: the date is compared as a date, from midnight of
+            ' Fecha_Inicio to before midnight of the day after Fecha_Fin, whatever time they carry.
+            .Where(New TField("A", "Bitacora_fecha_validacion"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+            .Where(New TField("A", "Bitacora_fecha_validacion"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
             ' This is an inner join, so log entries whose user has no Seg_Usuario row are
             ' dropped.
             .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
@@ -91,8 +91,8 @@ Public Class TRepSeg_BitacoraXOpcion
                 .Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Param.Menu_Id))
                 .Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Param.Opcion_id))
 
-                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                .Where(New TDateTOString(New TField("A", "Bitacora_fecha_validacion"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                .Where(New TField("A", "Bitacora_fecha_validacion"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                .Where(New TField("A", "Bitacora_fecha_validacion"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                 .Where(New TField("B", "Usuario_Id"), OperadoresFiltros.Igual, New TField("A", "Usuario_Id"))
 
                 .OrdenBy("A", "Bitacora_fecha_validacion", TipoOrden.Ascendente)

@@ -1,0 +1,52 @@
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.Reportes
+Imports Xunit
+
+''' <summary>
+''' Date ranges, report joins and the print log of 029. Each test has a company of its own (29878 on),
+''' whose rows it deletes first, so a run again finds only its own data.
+''' </summary>
+Public Class ReportesRangoFechasTests
+    Implements IClassFixture(Of RegistroOperacion)
+
+    Private Shared Function Conexion() As Acceso_Generico
+        Return New TTransaction(New Acceso_MSSQLServer(RegistroOperacion.Cadena, TipoBaseDatos.MSSQL)).Conexion
+    End Function
+
+    Private Shared Sub Insertar(pTabla As String, ParamArray pValores() As Object)
+        Dim vInsert As New TInsert(Conexion())
+        vInsert.Table = pTabla
+        For i = 0 To pValores.Length - 1 Step 2
+            vInsert.Into(CStr(pValores(i)), New TValue(pValores(i + 1)))
+        Next
+        Assert.True(vInsert.Execute(), vInsert.MSG_Error)
+    End Sub
+
+    Private Shared Sub Borrar(pEmpresa As Integer, ParamArray pTablas() As String)
+        For Each vTabla In pTablas
+            Dim vDelete As New TDelete(Conexion())
+            vDelete.Table = vTabla
+            vDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+            Assert.True(vDelete.Execute(), vDelete.MSG_Error)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub La_bitacora_general_lista_solo_las_validaciones_de_los_dias_pedidos()
+        Const Emp = 29878
+        Borrar(Emp, "Seg_Bitacora_Validacion_Opcion")
+        ' Inside March 2029: the 15th and the last day at 18:00; outside: April 2029 and March 2028.
+        For Each vFecha In {New Date(2029, 3, 15, 10, 30, 0), New Date(2029, 3, 31, 18, 0, 0), New Date(2029, 4, 20, 9, 0, 0), New Date(2028, 3, 25, 9, 0, 0)}
+            Insertar("Seg_Bitacora_Validacion_Opcion", "Emp_Id", Emp, "Suc_Id", 1, "Caja_Id", 1, "Modulo_Id", Emp, "Menu_Id", 1, "Opcion_Id", 1,
+                "Usuario_Id", 1, "Bitacora_Fecha_Validacion", vFecha, "Bitacora_Descripcion", "Validada", "Bitacora_Comentario", "",
+                "Bitacora_Tipo_Documento", "FAC", "Bitacora_Documento", vFecha.Day)
+        Next
+
+        Dim vReporte As New TRepSeg_BitacoraGeneral(New TParamRep With {.Empresa = Emp, .Modulo_id = Emp,
+            .Fecha_Inicio = New Date(2029, 3, 1), .Fecha_Fin = New Date(2029, 3, 31)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Assert.Equal({New Date(2029, 3, 15, 10, 30, 0), New Date(2029, 3, 31, 18, 0, 0)},
+            vReporte.Datos.Tables("Seg_Bitacora").Rows.Cast(Of DataRow).Select(Function(f) CDate(f("Fecha"))).ToArray())
+    End Sub
+End Class
