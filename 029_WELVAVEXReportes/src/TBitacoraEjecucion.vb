@@ -114,7 +114,9 @@ Public Class TBitacoraEjecucion
 
     ''' <summary>
     ''' Logs a row only when none exists yet for this report, document and type. The first print is
-    ''' then recorded once, and every later print finds that row and counts as a copy.
+    ''' then recorded once, and every later print finds that row and counts as a copy. True for an
+    ''' original (logged) or a copy, with _MsgError "** ORIGINAL **" or "** COPIA **"; False when the
+    ''' lookup or the insert fails, with the error in _MsgError.
     ''' </summary>
     Public Function Valida_Reimpresion_Reporte() As Boolean
         Try
@@ -123,8 +125,9 @@ Public Class TBitacoraEjecucion
             'Contar los reportes en la bitacora
             If Obtener_Registro_X_TipoDocumento() = True Then
                 'No hay registros se imprime el original 
-                Insert()
+                Return Insert()
             End If
+            Return _MsgError = "** COPIA **"
 
         Catch Ex As Exception
             Save_Msg(Me, Ex.Message, Ex.Source)

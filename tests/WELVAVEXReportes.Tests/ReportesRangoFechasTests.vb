@@ -49,4 +49,16 @@ Public Class ReportesRangoFechasTests
         Assert.Equal({New Date(2029, 3, 15, 10, 30, 0), New Date(2029, 3, 31, 18, 0, 0)},
             vReporte.Datos.Tables("Seg_Bitacora").Rows.Cast(Of DataRow).Select(Function(f) CDate(f("Fecha"))).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub Validar_la_reimpresion_responde_true_en_el_original_y_en_la_copia()
+        Dim vBitacora As New TBitacoraEjecucion(Conexion())
+        vBitacora.Col = New TRegBitacoraEjecucionReporte With {.Emp_Id = 29879, .Suc_Id = 1, .Report_ID = 29879,
+            .Usuario_Id = 1, .Bodega_Id = 1, .Documento_Id = DateTime.Now.Ticks Mod 1000000000, .Documento_Tipo = "FAC"}
+
+        Assert.True(vBitacora.Valida_Reimpresion_Reporte(), vBitacora.MSG_Error)
+        Assert.Equal("** ORIGINAL **", vBitacora.MSG_Error)
+        Assert.True(vBitacora.Valida_Reimpresion_Reporte(), vBitacora.MSG_Error)
+        Assert.Equal("** COPIA **", vBitacora.MSG_Error)
+    End Sub
 End Class
