@@ -49,10 +49,10 @@ Public Class TRepCom_EfectividadxArticulo
             .Where(New TField("OE", "Orden_Estado"), OperadoresFiltros.Igual, New TValue("AP"))
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
-            ' Both date bounds are inclusive and are compared as DD_MM_YYYY strings, so
-            ' Fecha_Inicio and Fecha_Fin must use that format.
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("OE", "Orden_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            ' Both days are inclusive: the creation date is compared as a date, from midnight of
+            ' Fecha_Inicio to before midnight of the day after Fecha_Fin, whatever time they carry.
+            .Where(New TField("OE", "Orden_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+            .Where(New TField("OE", "Orden_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
 
             .Where(New TField("OE", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
             .Where(New TField("OE", "Suc_Id"), OperadoresFiltros.Igual, New TField("S", "Suc_Id"))

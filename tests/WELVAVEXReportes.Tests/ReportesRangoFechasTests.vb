@@ -61,4 +61,25 @@ Public Class ReportesRangoFechasTests
         Assert.True(vBitacora.Valida_Reimpresion_Reporte(), vBitacora.MSG_Error)
         Assert.Equal("** COPIA **", vBitacora.MSG_Error)
     End Sub
+
+    <Fact>
+    Public Sub La_efectividad_por_articulo_suma_las_ordenes_de_un_rango_de_dos_meses()
+        Const Emp = 29880
+        Borrar(Emp, "Sucursal", "Proveedor", "Articulo_Info", "Orden_Local_Encabezado", "Orden_Local_Detalle")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("Proveedor", "Emp_Id", Emp, "Prov_Id", 3, "Prov_Nombre", "Distribuidora")
+        Insertar("Articulo_Info", "Emp_Id", Emp, "Articulo_Id", "EF1", "Articulo_Nombre", "Jabon", "Articulo_Codigo_Principal", "7401")
+        ' 15 January to 5 February 2029: orders of 20 January and 3 February count, that of 10 February not.
+        For Each vOrden In {({1, New Date(2029, 1, 20, 10, 0, 0), 1}), ({2, New Date(2029, 2, 3, 10, 0, 0), 2}), ({3, New Date(2029, 2, 10, 10, 0, 0), 4})}
+            Insertar("Orden_Local_Encabezado", "Emp_Id", Emp, "Suc_Id", 1, "Orden_Id", vOrden(0), "Prov_Id", 3, "Orden_Estado", "AP", "Orden_Fecha_Crea", vOrden(1))
+            Insertar("Orden_Local_Detalle", "Emp_ID", Emp, "Suc_ID", 1, "Orden_Id", vOrden(0), "Detalle_ID", 1, "Articulo_Id", "EF1",
+                "Detalle_Cantidad", vOrden(2), "Detalle_Cancelado", 0, "Detalle_Recibido", vOrden(2))
+        Next
+
+        Dim vReporte As New TRepCom_EfectividadxArticulo(New TParamRep With {.Empresa = Emp, .Sucursales = "1",
+            .Fecha_Inicio = New Date(2029, 1, 15), .Fecha_Fin = New Date(2029, 2, 5)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables("Efectividad").Rows.Cast(Of DataRow))
+        Assert.Equal(3.0, CDbl(vFila("Detalle_Cantidad")))
+    End Sub
 End Class
