@@ -41,10 +41,11 @@ Public Class TRepCom_PedidoEspecial
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
-            ' Each upper bound is applied, so a row must be at or before Fecha_Fin and also
-            ' before the day after it.
+            ' Each upper bound is applied, so a row must be on or before the day of Fecha_Fin (the
+            ' date alone, as yyyymmdd text, so any time of that day passes) and also before the
+            ' day after it.
             .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Pedido_Fecha_Crea")), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("A", "Pedido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.AddDays(1)))
 
         End With

@@ -82,4 +82,23 @@ Public Class ReportesRangoFechasTests
         Dim vFila = Assert.Single(vReporte.Datos.Tables("Efectividad").Rows.Cast(Of DataRow))
         Assert.Equal(3.0, CDbl(vFila("Detalle_Cantidad")))
     End Sub
+
+    <Fact>
+    Public Sub Los_pedidos_especiales_incluyen_todo_el_ultimo_dia()
+        Const Emp = 29881
+        Borrar(Emp, "Sucursal", "INV_Pedidos_Esp_Encabezado", "INV_Pedidos_Esp_Detalle")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        ' March 2029: the 1st at 09:00 and the 31st at 14:00 count, 1 April at midnight not.
+        For Each vPedido In {({1, New Date(2029, 3, 1, 9, 0, 0)}), ({2, New Date(2029, 3, 31, 14, 0, 0)}), ({3, New Date(2029, 4, 1)})}
+            Insertar("INV_Pedidos_Esp_Encabezado", "Emp_Id", Emp, "Suc_Id", 1, "Pedido_Id", vPedido(0), "Pedido_Estado", "GU", "Pedido_Fecha_Crea", vPedido(1))
+            Insertar("INV_Pedidos_Esp_Detalle", "Emp_Id", Emp, "Suc_Id", 1, "Pedido_Id", vPedido(0), "Detalle_Id", 1, "Articulo_Id", "PE" & CStr(vPedido(0)),
+                "Articulo_Nombre", "Pedido " & CStr(vPedido(0)), "Detalle_Cantidad", 1)
+        Next
+
+        Dim vReporte As New TRepCom_PedidoEspecial(New TParamRep With {.Empresa = Emp, .Sucursales = "1",
+            .Fecha_Inicio = New Date(2029, 3, 1), .Fecha_Fin = New Date(2029, 3, 31)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Assert.Equal({"PE1", "PE2"}, vReporte.Datos.Tables("Retiro_Diversificado").Rows.Cast(Of DataRow).
+            Select(Function(f) CStr(f("Articulo_Id"))).OrderBy(Function(a) a).ToArray())
+    End Sub
 End Class
