@@ -55,10 +55,11 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                    ' Both date bounds are inclusive. The creation date is compared as a
-                    ' DD_MM_YYYY string, so Fecha_Inicio and Fecha_Fin must use that same format.
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    ' Both days are inclusive: the creation date is compared as a date, from midnight
+                    ' of Fecha_Inicio to before midnight of the day after Fecha_Fin, whatever time
+                    ' they carry.
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                     .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
                     .Where(New TField("D", "Emp_Id"), OperadoresFiltros.Igual, New TField("S", "Emp_Id"))
                     ' The branch comes from each detail line, not from the suggestion header. The
@@ -91,8 +92,8 @@ Public Class TRepCom_SugeridoDetalle
                     .From(New TFrom("Sugerido_Detalle", "D", True))
 
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                     .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
 
                     ' The left join keeps detail lines that have no matching supplier. An inner
@@ -133,8 +134,8 @@ Public Class TRepCom_SugeridoDetalle
                     .From(JoinProv)
 
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Sugerido_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Sugerido_Fecha_Crea"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                     .Where(New TField("CC", "CC_Id"), OperadoresFiltros.En, New TConjunto(_Param.Centros_Compra))
                     .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("CC", "Emp_Id"))
                     .Where(New TField("E", "Centro_Compras"), OperadoresFiltros.Igual, New TField("CC", "CC_Id"))

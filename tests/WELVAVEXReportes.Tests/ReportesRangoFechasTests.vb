@@ -101,4 +101,24 @@ Public Class ReportesRangoFechasTests
         Assert.Equal({"PE1", "PE2"}, vReporte.Datos.Tables("Retiro_Diversificado").Rows.Cast(Of DataRow).
             Select(Function(f) CStr(f("Articulo_Id"))).OrderBy(Function(a) a).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub El_detalle_de_sugeridos_suma_los_sugeridos_de_un_rango_de_dos_meses()
+        Const Emp = 29882
+        Borrar(Emp, "Sucursal", "CentroCompras_Encabezado", "Sugerido_Encabezado", "Sugerido_Detalle")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("CentroCompras_Encabezado", "Emp_ID", Emp, "Cc_Id", 1, "CC_Nombre", "Compras")
+        ' 15 January to 5 February 2029: suggestions of 20 January and 3 February count, that of 10 February not.
+        For Each vSugerido In {({1, New Date(2029, 1, 20, 10, 0, 0), 1}), ({2, New Date(2029, 2, 3, 10, 0, 0), 2}), ({3, New Date(2029, 2, 10, 10, 0, 0), 4})}
+            Insertar("Sugerido_Encabezado", "Emp_ID", Emp, "Sugerido_ID", vSugerido(0), "Sugerido_Tipo", 1, "Centro_Compras", 1, "Sugerido_Estado", "AP",
+                "Sugerido_Fecha_Crea", vSugerido(1))
+            Insertar("Sugerido_Detalle", "Emp_ID", Emp, "Sugerido_ID", vSugerido(0), "Linea_ID", 1, "Suc_ID", 1, "Articulo_ID", "SG1",
+                "Cantidad", vSugerido(2), "Costo", 2.5)
+        Next
+
+        Dim vReporte As New TRepCom_SugeridoDetalle(New TParamRep With {.Empresa = Emp, .Centros_Compra = "1", .TipoSugerido = "0",
+            .Fecha_Inicio = New Date(2029, 1, 15), .Fecha_Fin = New Date(2029, 2, 5)})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Assert.Equal(3.0, vReporte.Datos.Tables("SugeridoTipos").Rows.Cast(Of DataRow).Sum(Function(f) CDbl(f("Cantidad"))))
+    End Sub
 End Class
