@@ -2,7 +2,8 @@ Imports WELVAVEX.AccesoDatos
 Imports WELVAVEX.AccesoTablas
 
 ''' <summary>
-''' Complaint notes for a single order, taken from the complaint header, detail and type tables.
+''' Complaint notes for a single order, taken from the complaint header, detail and type tables,
+''' with the order's location and call center.
 ''' </summary>
 Public Class TRepExp_Observacion
     Inherits TReporteBase
@@ -23,12 +24,26 @@ Public Class TRepExp_Observacion
             .From(New TFrom("Exp_Reclamo_Encabezado", "A", True))
             .From(New TFrom("Exp_Reclamo_Detalle", "B", True))
             .From(New TFrom("Exp_Tipo_Reclamo", "C", True))
+            ' The order (E), its location (U) and its call center (T) give the selected columns.
+            .From(New TFrom("Exp_Orden_Encabezado", "E", True))
+            .From(New TFrom("Exp_Ubicacion", "U", True))
+            .From(New TFrom("Exp_CallCenter", "T", True))
 
-            ' Header and detail are matched on company, complaint and call center.
+            ' Header and detail are matched on company, complaint and call center; the header's
+            ' order on company, call center and order.
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("A", "Reclamo_Id"), OperadoresFiltros.Igual, New TField("B", "Reclamo_Id"))
             .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("B", "CC_Id"))
-            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("A", "Orden_Id"))
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("E", "Emp_Id"))
+            .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("E", "CC_Id"))
+            .Where(New TField("A", "Orden_Id"), OperadoresFiltros.Igual, New TField("E", "Orden_Id"))
+
+            .Where(New TField("E", "Emp_Id"), OperadoresFiltros.Igual, New TField("U", "Emp_Id"))
+            .Where(New TField("E", "CC_Id"), OperadoresFiltros.Igual, New TField("U", "CC_Id"))
+            .Where(New TField("E", "Ubicacion_Id"), OperadoresFiltros.Igual, New TField("U", "Ubicacion_Id"))
+
+            .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TField("T", "Emp_Id"))
+            .Where(New TField("A", "CC_Id"), OperadoresFiltros.Igual, New TField("T", "CC_Id"))
 
             ' Complaint type is matched per company as well as by type id.
             .Where(New TField("B", "Emp_Id"), OperadoresFiltros.Igual, New TField("C", "Emp_Id"))

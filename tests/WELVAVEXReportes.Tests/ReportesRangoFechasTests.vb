@@ -121,4 +121,22 @@ Public Class ReportesRangoFechasTests
         Assert.True(vReporte.Generar(), vReporte.Msg_error)
         Assert.Equal(3.0, vReporte.Datos.Tables("SugeridoTipos").Rows.Cast(Of DataRow).Sum(Function(f) CDbl(f("Cantidad"))))
     End Sub
+
+    <Fact>
+    Public Sub Las_observaciones_de_una_orden_dan_su_ubicacion_y_su_call_center()
+        Const Emp = 29883
+        Borrar(Emp, "Exp_Reclamo_Encabezado", "Exp_Reclamo_Detalle", "Exp_Tipo_Reclamo", "Exp_Orden_Encabezado", "Exp_Ubicacion", "Exp_CallCenter")
+        Insertar("Exp_CallCenter", "Emp_id", Emp, "CC_id", 1, "CC_Nombre", "Central")
+        Insertar("Exp_Ubicacion", "Emp_Id", Emp, "CC_Id", 1, "Ubicacion_Id", "U7", "Ubicacion_Nombre", "Casa de Ana")
+        Insertar("Exp_Orden_Encabezado", "Emp_Id", Emp, "CC_Id", 1, "Orden_Id", 7, "Ubicacion_Id", "U7")
+        Insertar("Exp_Tipo_Reclamo", "Emp_id", Emp, "Tipo_id", 1, "Tipo_Nombre", "Entrega tardia")
+        Insertar("Exp_Reclamo_Encabezado", "Emp_Id", Emp, "Reclamo_Id", 1, "CC_Id", 1, "Orden_Id", 7)
+        Insertar("Exp_Reclamo_Detalle", "Emp_Id", Emp, "Reclamo_Id", 1, "CC_Id", 1, "Tipo_Id", 1)
+
+        Dim vReporte As New TRepExp_Observacion(New TParamRep With {.Empresa = Emp, .CallCenter = 1, .Orden = 7})
+        Assert.True(vReporte.Generar(), vReporte.Msg_error)
+        Dim vFila = Assert.Single(vReporte.Datos.Tables("Observacion").Rows.Cast(Of DataRow))
+        Assert.Equal("Casa de Ana", CStr(vFila("Ubicacion_Nombre")))
+        Assert.Equal("Central", CStr(vFila("CC_Nombre")))
+    End Sub
 End Class
