@@ -166,8 +166,8 @@ Public Class TRepFact_CierreXCajero_FaltanteSobrante
             ' equalities below.
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("CI", "Cierre_Fecha_Cierre"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             ' The tables are only listed in From, and they are joined by these equalities.
             ' Dropping any of them multiplies rows across companies, branches or registers and
             ' inflates every sum.

@@ -1,0 +1,58 @@
+Imports WELVAVEX.AccesoDatos
+Imports WELVAVEX.AccesoTablas
+Imports WELVAVEX.Reportes
+Imports Xunit
+
+''' <summary>
+''' Closing, sales, slip and stock reports. Each test has a company of its own (28930 on), whose rows it
+''' deletes first, so a run again finds only its own data.
+''' </summary>
+Public Class ReportesCierreYSaldosTests
+    Implements IClassFixture(Of RegistroOperacion)
+
+    Private Shared Function Conexion() As Acceso_Generico
+        Return New TTransaction(New Acceso_MSSQLServer(RegistroOperacion.Cadena, TipoBaseDatos.MSSQL)).Conexion
+    End Function
+
+    Private Shared Sub Insertar(pTabla As String, ParamArray pValores() As Object)
+        Dim vInsert As New TInsert(Conexion())
+        vInsert.Table = pTabla
+        For i = 0 To pValores.Length - 1 Step 2
+            vInsert.Into(CStr(pValores(i)), New TValue(pValores(i + 1)))
+        Next
+        Assert.True(vInsert.Execute(), vInsert.MSG_Error)
+    End Sub
+
+    Private Shared Sub Borrar(pEmpresa As Integer, ParamArray pTablas() As String)
+        For Each vTabla In pTablas
+            Dim vDelete As New TDelete(Conexion())
+            vDelete.Table = vTabla
+            vDelete.Where(New TField("Emp_Id"), OperadoresFiltros.Igual, New TValue(pEmpresa))
+            Assert.True(vDelete.Execute(), vDelete.MSG_Error)
+        Next
+    End Sub
+
+    Private Shared Function Filas(pReporte As TReporteBase, pTabla As String) As List(Of DataRow)
+        Assert.True(pReporte.Generar(), pReporte.Msg_error)
+        Return pReporte.Datos.Tables(pTabla).Rows.Cast(Of DataRow).ToList()
+    End Function
+
+    <Fact>
+    Public Sub Cierre_por_cajero_faltante_sobrante_lista_los_turnos_cerrados_en_el_rango()
+        Const Emp = 28930
+        Borrar(Emp, "Sucursal", "Caja", "Caja_Cierre")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("Caja", "Emp_Id", Emp, "Suc_Id", 1, "Caja_Id", 1, "Caja_Nombre", "Caja 1")
+        ' Shift 1 closes inside March 2029, shift 2 in April and shift 3 in March of the year before.
+        For Each vCierre In {({1, New Date(2029, 3, 15, 18, 0, 0)}), ({2, New Date(2029, 4, 20, 18, 0, 0)}), ({3, New Date(2028, 3, 20, 18, 0, 0)})}
+            Insertar("Caja_Cierre", "Emp_id", Emp, "Suc_id", 1, "Caja_id", 1, "Cierre_id", vCierre(0), "Usuario_Id", 1,
+                "Cierre_Estado", "CLOSE", "Cierre_Fecha_Cierre", vCierre(1), "Cierre_Total", 100, "Cierre_FP_Efectivo", 100)
+        Next
+
+        Dim vFilas = Filas(New TRepFact_CierreXCajero_FaltanteSobrante(New TParamRep With {.Empresa = Emp, .Sucursales = "1",
+            .Fecha_Inicio = New Date(2029, 3, 1), .Fecha_Fin = New Date(2029, 3, 31)}), "CIERRES")
+        Dim vFila = Assert.Single(vFilas)
+        Assert.Equal(1, CInt(vFila("Cierre_Id")))
+        Assert.Equal(100.0, CDbl(vFila("Cierre_Total")))
+    End Sub
+End Class
