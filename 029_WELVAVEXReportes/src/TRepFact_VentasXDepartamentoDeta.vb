@@ -52,9 +52,6 @@ Public Class TRepFact_VentasXDepartamentoDeta
             ' The department filter applies to the article's own department, and D is reached
             ' through the article, not through the statistics rows.
             .Where(New TField("A", "Depto_Id"), OperadoresFiltros.En, New TConjunto(_Param.Departamentos))
-            ' Statistics rows with Estadistica_Costo below 1, such as zero-cost rows, are left out
-            ' of every total.
-            .Where(New TField("E", "Estadistica_Costo"), OperadoresFiltros.MayorOIgual, New TValue(1))
 
 
             ' Emp_Id is matched on every join so articles and departments of another company are

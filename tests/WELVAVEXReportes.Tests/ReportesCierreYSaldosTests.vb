@@ -55,4 +55,23 @@ Public Class ReportesCierreYSaldosTests
         Assert.Equal(1, CInt(vFila("Cierre_Id")))
         Assert.Equal(100.0, CDbl(vFila("Cierre_Total")))
     End Sub
+
+    <Fact>
+    Public Sub Ventas_por_departamento_detalle_incluye_articulos_sin_costo()
+        Const Emp = 28932
+        Borrar(Emp, "Sucursal", "Departamento", "Articulo_Info", "Estadistica_Vta_Dia_Articulo")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("Departamento", "Emp_Id", Emp, "Depto_Id", 1, "Depto_Nombre", "Servicios")
+        ' A service with no cost and an article with a cost of 5, both sold in the range.
+        For Each vArt In {({"S1", 0.0}), ({"P1", 5.0})}
+            Insertar("Articulo_Info", "Emp_Id", Emp, "Articulo_Id", vArt(0), "Articulo_Codigo_Principal", vArt(0), "Articulo_Nombre", "Articulo " & CStr(vArt(0)), "Depto_Id", 1)
+            Insertar("Estadistica_Vta_Dia_Articulo", "Emp_Id", Emp, "Suc_Id", 1, "Articulo_Id", vArt(0), "Fecha_Id", New Date(2029, 3, 10),
+                "Estadistica_Costo", vArt(1), "Estadistica_Precio", 20, "Estadistica_Precio_Exento", 20, "Estadistica_Precio_Gravado", 0,
+                "Estadistica_Descuento", 0, "Estadistica_Impuesto", 0, "Estadistica_Gasto", 0, "Estadistica_Cantidad_Lineas", 1)
+        Next
+
+        Dim vFilas = Filas(New TRepFact_VentasXDepartamentoDeta(New TParamRep With {.Empresa = Emp, .Sucursales = "1", .Departamentos = "1",
+            .Fecha_Inicio = New Date(2029, 3, 10), .Fecha_Fin = New Date(2029, 3, 10)}), "VentasXDepartamentoDeta")
+        Assert.Equal({"P1", "S1"}, vFilas.Select(Function(f) CStr(f("Articulo_Id"))).OrderBy(Function(a) a).ToArray())
+    End Sub
 End Class
