@@ -70,10 +70,10 @@ Public Class TRepInv_BoletaCEDIResumen
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
-            ' Creation dates are formatted as DD_MM_YYYY text before they are compared with
-            ' Fecha_Inicio and Fecha_Fin, so the parameters must use that same format.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
+            ' Creation dates are compared by day as year-month-day text, the form the date values
+            ' take, so they sort in date order.
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             ' Only one status per run. The same filter is repeated on the archive query, so
             ' both halves return the same status.
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
@@ -114,8 +114,8 @@ Public Class TRepInv_BoletaCEDIResumen
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(Me._Param.Estado))
 
             ' Sorting by Boleta_Id is declared only on the archive query, which is the last
@@ -193,8 +193,8 @@ Public Class TRepInv_BoletaExteriorDetalle
 
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(Me._Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Sucursales))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(Me._Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(Me._Param.Fecha_Fin))
             If Not Me._Param.TodosArticulos Then
                 .Where(New TField("A", "Articulo_Id"), OperadoresFiltros.En, New TConjunto(Me._Param.Articulos))
             End If

@@ -102,10 +102,10 @@ Public Class TRepInv_BoletaCEDIDetalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            ' Creation dates are turned into day-month-year text before they are compared, so
-            ' Fecha_Inicio and Fecha_Fin must be given in that same text form.
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            ' Creation dates are compared by day as year-month-day text, the form the date values
+            ' take, so they sort in date order.
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
         End With
 
@@ -167,8 +167,8 @@ Public Class TRepInv_BoletaCEDIDetalle
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("BE", "Boleta_Fecha_Crea"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
 
             ' Ordering by Boleta_Id is set only on the archived query, the last one in the union.
             ' The current query declares none.

@@ -74,4 +74,27 @@ Public Class ReportesCierreYSaldosTests
             .Fecha_Inicio = New Date(2029, 3, 10), .Fecha_Fin = New Date(2029, 3, 10)}), "VentasXDepartamentoDeta")
         Assert.Equal({"P1", "S1"}, vFilas.Select(Function(f) CStr(f("Articulo_Id"))).OrderBy(Function(a) a).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub Boleta_CEDI_detalle_lista_solo_las_boletas_creadas_en_el_rango()
+        Const Emp = 28933
+        Borrar(Emp, "Sucursal", "Bodega", "Articulo_Info", "Boleta_CEDI_Encabezado", "Boleta_CEDI_Detalle",
+            "Boleta_CEDI_Encabezado_Hist", "Boleta_CEDI_Detalle_Hist")
+        For Each vSuc In {1, 9}
+            Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", vSuc, "Suc_Nombre", "Sucursal " & vSuc)
+        Next
+        Insertar("Bodega", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Bodega_Nombre", "Principal")
+        Insertar("Articulo_Info", "Emp_Id", Emp, "Articulo_Id", "B1", "Articulo_Nombre", "Jabon")
+        ' Slip 1 is created inside March 2029, slip 2 in April and slip 3 in March of the year before.
+        For Each vBoleta In {({1, New Date(2029, 3, 15, 9, 0, 0)}), ({2, New Date(2029, 4, 10, 9, 0, 0)}), ({3, New Date(2028, 3, 20, 9, 0, 0)})}
+            Insertar("Boleta_CEDI_Encabezado", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Boleta_Id", vBoleta(0), "Cedi_Id", 9,
+                "Pedido_Id", 1, "SubPedido_Id", 1, "Boleta_Estado", "AP", "Boleta_Fecha_Crea", vBoleta(1))
+            Insertar("Boleta_CEDI_Detalle", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Boleta_Id", vBoleta(0), "Detalle_Id", 1,
+                "Articulo_Id", "B1", "Detalle_Cantidad", 4)
+        Next
+
+        Dim vFilas = Filas(New TRepInv_BoletaCEDIDetalle(New TParamRep With {.Empresa = Emp, .Sucursales = "1", .Estado = "AP",
+            .TodosArticulos = True, .Fecha_Inicio = New Date(2029, 3, 1), .Fecha_Fin = New Date(2029, 3, 31)}), "BoletaLocalDetalle")
+        Assert.Equal(1, CInt(Assert.Single(vFilas)("Boleta_Id")))
+    End Sub
 End Class
