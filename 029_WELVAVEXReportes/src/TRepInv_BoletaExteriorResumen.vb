@@ -57,10 +57,10 @@ Public Class TRepInv_BoletaExteriorResumen
             .Where(New TField("A", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("A", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
 
-            ' Both dates are compared as month-day-year text, so Fecha_Inicio and Fecha_Fin must
-            ' come in that same format.
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MMddYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.MMddYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            ' Both dates are compared by day as year-month-day text, the form the date values
+            ' take, so they sort in date order.
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
+            .Where(New TDateTOString(New TField("A", "Boleta_Fecha"), FormatoFechas.YYYYMMdd), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
             .Where(New TField("A", "Boleta_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
 
             ' A branch is keyed by company and branch; a warehouse also needs its own id, so all

@@ -97,4 +97,21 @@ Public Class ReportesCierreYSaldosTests
             .TodosArticulos = True, .Fecha_Inicio = New Date(2029, 3, 1), .Fecha_Fin = New Date(2029, 3, 31)}), "BoletaLocalDetalle")
         Assert.Equal(1, CInt(Assert.Single(vFilas)("Boleta_Id")))
     End Sub
+
+    <Fact>
+    Public Sub Boleta_exterior_resumen_lista_las_boletas_de_un_rango_que_cruza_el_anno()
+        Const Emp = 28934
+        Borrar(Emp, "Sucursal", "Bodega", "Boleta_Exterior_Encabezado_Hist")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("Bodega", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Bodega_Nombre", "Principal")
+        ' Slips 1 and 2 fall in the range from 15 December 2028 to 31 January 2029, slip 3 in February.
+        For Each vBoleta In {({1, New Date(2028, 12, 20, 9, 0, 0)}), ({2, New Date(2029, 1, 10, 9, 0, 0)}), ({3, New Date(2029, 2, 5, 9, 0, 0)})}
+            Insertar("Boleta_Exterior_Encabezado_Hist", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Boleta_Id", vBoleta(0), "Calculo_Id", 1,
+                "Boleta_Estado", "AP", "Boleta_Fecha", vBoleta(1), "Boleta_Total", 100)
+        Next
+
+        Dim vFilas = Filas(New TRepInv_BoletaExteriorResumen(New TParamRep With {.Empresa = Emp, .Sucursales = "1", .Estado = "AP",
+            .Fecha_Inicio = New Date(2028, 12, 15), .Fecha_Fin = New Date(2029, 1, 31)}), "BoletaLocalResumen")
+        Assert.Equal({1, 2}, vFilas.Select(Function(f) CInt(f("Boleta_Id"))).ToArray())
+    End Sub
 End Class
