@@ -56,8 +56,8 @@ Public Class TRepInv_SaldosXMarca
             .Where(New TField("AXB", "Emp_Id"), OperadoresFiltros.Igual, New TField("B", "Emp_Id"))
             .Where(New TField("AXB", "Suc_Id"), OperadoresFiltros.Igual, New TField("B", "Suc_Id"))
             .Where(New TField("AXB", "Bodega_Id"), OperadoresFiltros.Igual, New TField("B", "Bodega_Id"))
-            ' Cantidad_Existencia picks the stock condition: 0 positive, 1 zero or more, 2 zero or
-            ' less, 3 negative, 4 exactly zero, 5 anything but zero. 6, and any other value, adds
+            ' Cantidad_Existencia picks the stock condition: 0 positive, 1 zero or more, 2 negative,
+            ' 3 zero or less, 4 exactly zero, 5 anything but zero. 6, and any other value, adds
             ' no condition, so every balance is listed.
             Select Case _Param.Cantidad_Existencia
                 Case 0
@@ -67,9 +67,9 @@ Public Class TRepInv_SaldosXMarca
                 Case 1
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MayorOIgual, New TValue(0))
                 Case 2
-                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
-                Case 3
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Menor, New TValue(0))
+                Case 3
+                    .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.MenorOIgual, New TValue(0))
                 Case 4
                     .Having(New TSum(New TField("AXB", "AXB_Existencia"), "AXB_Existencia"), OperadoresFiltros.Igual, New TValue(0))
                 Case 5

@@ -114,4 +114,24 @@ Public Class ReportesCierreYSaldosTests
             .Fecha_Inicio = New Date(2028, 12, 15), .Fecha_Fin = New Date(2029, 1, 31)}), "BoletaLocalResumen")
         Assert.Equal({1, 2}, vFilas.Select(Function(f) CInt(f("Boleta_Id"))).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub Saldos_por_marca_con_la_opcion_2_lista_solo_existencias_negativas()
+        Const Emp = 28935
+        Borrar(Emp, "Sucursal", "Bodega", "Marca", "Articulo_Info", "Articulo_X_Bodega", "Articulo_X_Sucursal")
+        Insertar("Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Suc_Nombre", "Centro")
+        Insertar("Bodega", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Bodega_Nombre", "Principal")
+        Insertar("Marca", "Emp_Id", Emp, "Marca_Id", 1, "Marca_Nombre", "Marca 1")
+        ' N1 has a negative balance, Z1 a balance of zero.
+        For Each vArt In {({"N1", -3D}), ({"Z1", 0D})}
+            Insertar("Articulo_Info", "Emp_Id", Emp, "Articulo_Id", vArt(0), "Articulo_Codigo_Principal", vArt(0), "Articulo_Nombre", "Articulo " & CStr(vArt(0)), "Marca_Id", 1)
+            Insertar("Articulo_X_Bodega", "Emp_Id", Emp, "Suc_Id", 1, "Bodega_Id", 1, "Articulo_Id", vArt(0), "AxB_Existencia", vArt(1), "AxB_Comprometido", 0D)
+            Insertar("Articulo_X_Sucursal", "Emp_Id", Emp, "Suc_Id", 1, "Articulo_Id", vArt(0), "AxS_Costo_Actual", 2.0, "AxS_Ultimo_Costo", 2.0)
+        Next
+
+        ' Option 2 is "below zero" and 3 "zero or below", as in the stock by department report.
+        Dim vFilas = Filas(New TRepInv_SaldosXMarca(New TParamRep With {.Empresa = Emp, .Sucursales = "1", .Bodegas = "1", .Marcas = "1",
+            .TodosArticulos = True, .Cantidad_Existencia = 2}), "Saldos_Detalle")
+        Assert.Equal("N1", CStr(Assert.Single(vFilas)("Id")))
+    End Sub
 End Class
