@@ -91,7 +91,7 @@ Public Class TEquivalente
                 If _Cols.Principal Then
                     Dim data As New TArticulo(_Transaccion.Conexion)
                     If Not data.Modificar_Codigo_Principal(_Cols.Articulo_Id, _Cols.Equivalente_Id) Then
-                        Return False
+                        Throw New Exception(data.MSG_Error)
                     End If
                 End If
 
