@@ -31,9 +31,10 @@ Public Function Consulta_Fecha_Mermas(ByVal pEmp_Id As Integer, pRol_Id As Integ
     ' This is the "no date" value. It is returned unchanged if the query fails to open, finds
     ' no rows or throws.
     Fecha = "1900-01-01"
+    Dim tran As TTransaction = Nothing
 
     Try
-        Dim tran As New TTransaction(GalvoVel.Dashboard.ToString, "")
+        tran = New TTransaction(GalvoVel.Dashboard.ToString, "")
 
         '-INICIO-23.03.2012-------------------------------------------------------
         Dim Usuario As New TSegUsuario(tran.Conexion)
@@ -85,6 +86,8 @@ Public Function Consulta_Fecha_Mermas(ByVal pEmp_Id As Integer, pRol_Id As Integ
         ' the default date.
         WELVAVEX.MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
         _MsgError = ex.Message
+    Finally
+        If tran IsNot Nothing Then tran.Conexion.Close()
     End Try
 
     Return Fecha
@@ -103,9 +106,10 @@ Public Function Lista_Mermas_XML(ByRef listaRetorno As List(Of TRegMermasDashboa
     Dim lstSucIds As New List(Of Integer)
     Dim oDrs As DataRowCollection
     Dim nuevaLista As List(Of TRegMermasDashboard)
+    Dim tran As TTransaction = Nothing
 
     Try
-        Dim tran As New TTransaction(GalvoVel.Dashboard.ToString, "")
+        tran = New TTransaction(GalvoVel.Dashboard.ToString, "")
 
         '-INICIO-23.03.2012-------------------------------------------------------
         Dim Usuario As New TSegUsuario(tran.Conexion)
@@ -209,6 +213,8 @@ Public Function Lista_Mermas_XML(ByRef listaRetorno As List(Of TRegMermasDashboa
         ' Any exception, including a failed conversion while mapping, ends up here with
         ' listaRetorno left unchanged.
         Return False
+    Finally
+        If tran IsNot Nothing Then tran.Conexion.Close()
     End Try
 
 End Function

@@ -10,12 +10,13 @@ Partial Public Class TDashboardData
     ''' </summary>
     Public Function Lista_Ticket_Promedio_XML(ByRef listaRetorno As List(Of TRegTicketPromedioDashboard), pPeriodo As String, pEmp_Id As Integer, pRol_Id As Integer, pUsuario_Id As Integer) As Boolean
         Dim listaSucursales As List(Of Integer) = New List(Of Integer)
+        Dim _TransaccionSeg As TTransaction = Nothing
 
         Try
 
             ' The allowed branches come from the security database through its own transaction.
             ' The dashboard query below uses this instance's _Transaccion connection.
-            Dim _TransaccionSeg As TTransaction = New TTransaction(WELVAVEX.AccesoDatos.GalvoVel.SegLiquidacion.ToString(), "")
+            _TransaccionSeg = New TTransaction(WELVAVEX.AccesoDatos.GalvoVel.SegLiquidacion.ToString(), "")
             Dim _seg As New WELVAVEX.Seguridad.TSegUsuario(_TransaccionSeg.Conexion)
 
             ' If the branch lookup fails, listaSucursales stays empty, so every row is filtered
@@ -103,6 +104,8 @@ Partial Public Class TDashboardData
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return Nothing
+        Finally
+            If _TransaccionSeg IsNot Nothing Then _TransaccionSeg.Conexion.Close()
         End Try
     End Function
 
@@ -116,10 +119,11 @@ Partial Public Class TDashboardData
         Dim tickets As List(Of TRegTicketPromedioDashboard)
         ' This fallback is returned whenever no date is found, including from the Catch block.
         Dim fecha As DateTime = CDate("1900-01-01")
+        Dim _TransaccionSeg As TTransaction = Nothing
 
         Try
 
-            Dim _TransaccionSeg As TTransaction = New TTransaction(WELVAVEX.AccesoDatos.GalvoVel.SegLiquidacion.ToString(), "")
+            _TransaccionSeg = New TTransaction(WELVAVEX.AccesoDatos.GalvoVel.SegLiquidacion.ToString(), "")
             Dim _seg As New WELVAVEX.Seguridad.TSegUsuario(_TransaccionSeg.Conexion)
 
             If _seg.Obtener_Localizacion(pRol_Id, pUsuario_Id) Then
@@ -159,6 +163,8 @@ Partial Public Class TDashboardData
             WELVAVEX.MENSAJES.Metodos.Save_Msg(Me, ex.Message, ex.Source)
             _MsgError = ex.Message
             Return fecha
+        Finally
+            If _TransaccionSeg IsNot Nothing Then _TransaccionSeg.Conexion.Close()
         End Try
     End Function
 
