@@ -212,6 +212,7 @@ Public Class TCompras
 
             oSql1.Selected(New AccesoDatos.TField("", "row_number() over(order by Orden)", "PosicionSAP"))
             oSql1.Selected(New AccesoDatos.TField("A", "Descripcion"))
+            oSql1.Selected(New AccesoDatos.TField("", "row_number() over(partition by Descripcion order by Orden)", "Repeticion"))
 
 
             oSql1.From(New AccesoDatos.TFrom("SAP_Entrada_Detalle", "A", True))
@@ -239,11 +240,13 @@ Public Class TCompras
             ' lines are not.
             oSql1.Where(New AccesoDatos.TField("A", "Documento"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("B", "FactDocumento"))
 
-            oJoin1 = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Inner, oSql1, "C")
+            oJoin1 = New AccesoDatos.TJoin(AccesoDatos.TTipoJoin.Left, oSql1, "C")
 
             ' Return lines are matched to invoice lines by equal Descripcion, so renaming a
-            ' description on either side breaks the match.
+            ' description on either side breaks the match and the line gets the -1 fallback.
+            ' Where the invoice repeats a description, its first line in Orden order is used.
             oJoin1.Where(New AccesoDatos.TField("C", "Descripcion"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TField("A", "Descripcion"))
+            oJoin1.Where(New AccesoDatos.TField("C", "Repeticion"), AccesoDatos.OperadoresFiltros.Igual, New AccesoDatos.TValue(1))
 
             Dim oSql As AccesoDatos.TQuery
             oSql = New AccesoDatos.TQuery(_Transaccion.Conexion)

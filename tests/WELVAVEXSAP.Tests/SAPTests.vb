@@ -100,4 +100,22 @@ Public Class SAPTests
             "Select Cast(Moneda_Id As varchar(5)) + '|' + Moneda_Nombre + '|' + Moneda_Simbolo + '|' + Cast(Cast(Moneda_Activa As int) As varchar(1)) From Moneda Where Emp_Id = 6000 And Codigo_Interfaz = 'EUR'")))
         Assert.Equal(2, CInt(Ejecutar("Select Count(*) From Moneda Where Emp_Id = 6000")))
     End Sub
+
+    <Fact>
+    Public Sub Devolucion_de_compra_da_una_posicion_por_linea_y_menos_uno_a_la_que_no_esta_en_la_entrada()
+        Catalogos()
+        Ejecutar("Delete From SAP_Entrada_Detalle Where Emp_Id = 6000")
+        Ejecutar("Delete From SAP_Entrada_Devolucion Where Emp_Id = 6000")
+        ' Entry E-1 has two lines described Arroz; return R-1 gives back one Arroz and a Flete that is not on the entry.
+        For Each vLinea In {"1, 'E-1', 1, 'Arroz', 10", "1, 'E-1', 2, 'Arroz', 20", "1, 'E-1', 3, 'Frijol', 30", "2, 'R-1', 1, 'Arroz', 10", "2, 'R-1', 2, 'Flete', 20"}
+            Ejecutar("Insert Into SAP_Entrada_Detalle (Emp_Id, Cadena_id, Suc_id, Asiento_Tipo, Asiento_Id, Documento, NumLinea, Descripcion, Orden, Cuenta_Conta, Monto, Credito, Requiere_Impuesto, Tipo_Cuenta) " &
+                     "Values (6000, 6, 1, 'COMPRA', " & vLinea & ", '5101', 10, 0, 0, 1)")
+        Next
+        Ejecutar("Insert Into SAP_Entrada_Devolucion (Emp_Id, Cadena_id, Suc_id, Asiento_Tipo, Asiento_Id, Documento, FactDocumento) Values (6000, 6, 1, 'COMPRA', 2, 'R-1', 'E-1')")
+        Dim vCompras As New TCompras(Conexion())
+        Dim vDetalle = vCompras.List_Detalle(New TRegSAPCompraEncabezado With {.Emp_Id = 6000, .Cadena_id = 6, .Suc_Id = 1, .Asiento_Tipo = "COMPRA", .Asiento_Id = 2, .Documento = "R-1", .TipoDoc_id = 2})
+
+        Assert.NotNull(vDetalle)
+        Assert.Equal({"Arroz|1", "Flete|-1"}, vDetalle.Select(Function(l) l.Descripcion & "|" & l.Orden).ToArray())
+    End Sub
 End Class
