@@ -26,10 +26,14 @@ Public Class TWhen
         _Comparacion = pComparacion
     End Sub
 
-    Public Function Fx(ByVal BD As TipoBaseDatos) As String
+    ''' <summary>
+    ''' pBuscado is True for a CASE with no base expression: that form is written as When ... Then
+    ''' on every database, as DECODE needs a base expression.
+    ''' </summary>
+    Public Function Fx(ByVal BD As TipoBaseDatos, Optional ByVal pBuscado As Boolean = False) As String
         Dim str As String
 
-        If BD = TipoBaseDatos.MSSQL Then
+        If BD = TipoBaseDatos.MSSQL OrElse pBuscado Then
             If _Exp2 Is Nothing Then
                 Fx = " When " + _Exp.Fx(BD) + " Then " + _Result.Fx(BD)
                 Exit Function
@@ -130,12 +134,12 @@ Public Class TCase
         Dim ls_when As String
         ls_when = ""
         For Each obj As TWhen In _Lista
-            If ls_when <> "" AndAlso BD <> TipoBaseDatos.MSSQL Then ls_when += ","
-            ls_when += obj.Fx(BD) + CStr(Chr(13))
+            If ls_when <> "" AndAlso BD <> TipoBaseDatos.MSSQL AndAlso _Exp IsNot Nothing Then ls_when += ","
+            ls_when += obj.Fx(BD, _Exp Is Nothing) + CStr(Chr(13))
         Next
 
 
-        If BD = TipoBaseDatos.MSSQL Then
+        If BD = TipoBaseDatos.MSSQL OrElse _Exp Is Nothing Then
             If _Exp IsNot Nothing Then
                 If _Else IsNot Nothing Then
                     Fx = " Case " + _Exp.Fx(BD) + Chr(13) + ls_when + " Else " + _Else.Fx(BD) + " End "

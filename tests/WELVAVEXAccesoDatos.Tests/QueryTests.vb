@@ -89,4 +89,12 @@ Public Class QueryTests
         q.Genere_Query()
         Assert.Equal("Select A.Rol_Id From dbo.Seg_Rol A WITH(NOLOCK)", Plano(q.SQL))
     End Sub
+
+    <Fact>
+    Public Sub Case_sin_expresion_base_para_Oracle()
+        Dim c As New TCase(Nothing, New TValue(0), "Signo")
+        c.AddWhen(New TField("A", "Monto"), OperadoresFiltros.Mayor, New TValue(0), New TValue(1))
+        c.AddWhen(New TField("A", "Monto"), OperadoresFiltros.Menor, New TValue(0), New TValue(-1))
+        Assert.Equal("Case When A.Monto > 0 Then 1 When A.Monto < 0 Then -1 Else 0 End Signo", Plano(c.Value(TipoBaseDatos.ORACLE)))
+    End Sub
 End Class
