@@ -70,15 +70,16 @@ Public Class TRepInv_MovimientosTraslados
                 ' Incoming transfers are matched on the destination branch and dated by
                 ' receipt. Outgoing ones are matched on the sending branch and dated by the
                 ' movement date. Switching the date column changes which movements fall in the
-                ' range.
+                ' range. Both days are inclusive: the date is compared as a date, from midnight of
+                ' Fecha_Inicio to before midnight of the day after Fecha_Fin.
                 If _Param.EsEntrada Then 'PARA EL TIPO DE MOVIMIENTO DE ENTRADA
                     .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                 Else 'PARA EL TIPO DE MOVIMIENTO DE SALIDA.
                     .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                 End If
 
                 ' Or evaluates both sides, and comparing Nothing with "" is True in VB, so a
@@ -153,12 +154,12 @@ Public Class TRepInv_MovimientosTraslados
                 .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
                 If _Param.EsEntrada Then 'PARA EL TIPO DE MOVIMIENTO DE ENTRADA
                     .Where(New TField("E", "Suc_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha_Recibido"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Mov_Fecha_Recibido"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                 Else 'PARA EL TIPO DE MOVIMIENTO DE SALIDA.
                     .Where(New TField("E", "Suc_Id"), OperadoresFiltros.Igual, New TValue(_Param.Sucursal))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-                    .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+                    .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+                    .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
                 End If
                 If IsNothing(_Param.Bodegas) Or _Param.Bodegas = "" Then
                     .Where(New TField("E", "Bodega_Destino"), OperadoresFiltros.Igual, New TValue(_Param.Bodega))
