@@ -53,8 +53,8 @@ Public Class TRepFact_UtilidadXProveedorEst
 
             .Where(New TField("S", "Emp_Id"), OperadoresFiltros.Igual, New TValue(_Param.Empresa))
             .Where(New TField("S", "Suc_Id"), OperadoresFiltros.En, New TConjunto(_Param.Sucursales))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Fecha_Id"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("E", "Fecha_Id"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+            .Where(New TField("E", "Fecha_Id"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
             .Where(New TField("AP", "Prov_Id"), OperadoresFiltros.En, New TConjunto(_Param.Proveedores))
             ' Every row that enters the sums has a cost of at least 1. This keeps Costo_Total
             ' above zero for the division in Margen_Costo.
