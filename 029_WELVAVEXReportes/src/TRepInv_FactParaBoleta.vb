@@ -36,10 +36,10 @@ Public Class TRepInv_FactParaBoleta
 
             .Where(New TField("A", "Emp_ID"), OperadoresFiltros.Igual, New TField("S", "Emp_ID"))
             .Where(New TField("A", "Suc_ID"), OperadoresFiltros.Igual, New TField("S", "Suc_ID"))
-            ' Factura_Fecha is turned into DD_MM_YYYY text before it is compared. Fecha_Fin is
-            ' used as is, with no added day.
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("A", "Factura_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            ' Both days are inclusive: Factura_Fecha is compared as a date, from midnight of
+            ' Fecha_Inicio to before midnight of the day after Fecha_Fin, whatever time they carry.
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+            .Where(New TField("A", "Factura_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
 
             .OrdenBy("S", "Suc_Id")
 
