@@ -50,8 +50,8 @@ Public Class TRepInv_MovimientosPendientes : Inherits TReporteBase
             .Where(New TField("SD", "Emp_Id"), OperadoresFiltros.Igual, New TField("EM", "Emp_ID"))
             ' Only transfer movement types are kept.
             .Where(New TField("T", "Tipo_Tipo_Movimiento"), OperadoresFiltros.Igual, New TValue(Tipo_Mov_Clasificacion.Traslado))
-            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio))
-            .Where(New TDateTOString(New TField("E", "Mov_Fecha"), FormatoFechas.ddMMYYYY), OperadoresFiltros.MenorOIgual, New TValue(_Param.Fecha_Fin))
+            .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.MayorOIgual, New TValue(_Param.Fecha_Inicio.Date))
+            .Where(New TField("E", "Mov_Fecha"), OperadoresFiltros.Menor, New TValue(_Param.Fecha_Fin.Date.AddDays(1)))
             .Where(New TField("E", "Mov_Estado"), OperadoresFiltros.Igual, New TValue(_Param.Estado))
             ' Every join also matches Emp_ID, because branch and type IDs are only unique within a
             ' company; without it, rows would repeat across companies.
