@@ -202,6 +202,7 @@ namespace WELVAVEX.Planillas
         {
             try
             {
+                ColsList.Clear();
                 List<TRegExcepcionesFeriados> Items = new List<TRegExcepcionesFeriados>();
                 WELVAVEX.AccesoDatos.TQuery SQLdc = new WELVAVEX.AccesoDatos.TQuery(this._Transaccion.Conexion);
                 SQLdc.Selected(new TField("A", "Empresa"));
@@ -234,8 +235,7 @@ namespace WELVAVEX.Planillas
                         _Eof = false;
                         Clear();
                         _Data.Tables.Add(SQLdc.Data);
-                        // ColsList is not cleared first, so each successful call appends its rows
-                        // to those from earlier calls.
+                        // ColsList was emptied at the start, so it holds only this call's rows.
                         Record_Load_List();
                         return true;
                     }

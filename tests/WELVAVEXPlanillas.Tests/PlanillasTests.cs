@@ -391,5 +391,26 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vEncabezado.Listar(new ParamFilter { Empresa = 2655, Fecha = new DateTime(1900, 1, 1), Estado = "A" }), vEncabezado.MsgError);
             Assert.Equal(new[] { 2 }, vEncabezado.ColsList.Select(c => c.Id));
         }
+
+        // Listing the holiday exceptions twice on one instance, the second time for another month, gives only that month's rows.
+        [Fact]
+        public void ExcepcionesFeriados_ListarDosVeces_SoloLaUltimaLista()
+        {
+            var vConexion = Conexion();
+            var vBorrar = new TDelete(vConexion) { Table = "PL_ExcepcionesFeriados" };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(2698));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            var vExcepciones = new TExcepcionesFeriados(vConexion);
+            foreach (int vMes in new[] { 4, 12 })
+            {
+                vExcepciones.Cols = new TRegExcepcionesFeriados { Empresa = 2698, Dia = 1, Mes = vMes, Nombre = "Feriado " + vMes, Usuario = "", Estado = true, Usuario_Modifica = "" };
+                Assert.True(vExcepciones.Guardar(), vExcepciones.MsgError);
+            }
+
+            vExcepciones = new TExcepcionesFeriados(vConexion);
+            Assert.True(vExcepciones.Listar(new ParamFilter { Empresa = 2698, Mes = 4 }), vExcepciones.MsgError);
+            Assert.True(vExcepciones.Listar(new ParamFilter { Empresa = 2698, Mes = 12 }), vExcepciones.MsgError);
+            Assert.Equal(new[] { 12 }, vExcepciones.ColsList.Select(c => c.Mes));
+        }
     }
 }
