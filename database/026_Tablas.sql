@@ -317,7 +317,7 @@ CREATE TABLE PLMarca_Justificacion_Horario_Detalle (
     JustificacionID int NULL,
     JustificacionDetalleID int NULL,
     Semana int NULL,
-    Dia int NULL,
+    Dia varchar(200) NULL,
     FechaMarca datetime NULL,
     Estado varchar(200) NULL,
     HorasLaborables int NULL,

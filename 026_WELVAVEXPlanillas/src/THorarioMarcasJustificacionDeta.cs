@@ -28,8 +28,9 @@ namespace WELVAVEX.Planillas
         #endregion
 
         /// <summary>
-        /// Loads schedule headers for the value in Cols.Empresa and maps only the first returned
-        /// row into Cols. Returns false both when the query fails and when it finds no rows.
+        /// Loads the justification detail lines for the value in Cols.Empresa and maps only the
+        /// first returned row into Cols. Returns false both when the query fails and when it finds
+        /// no rows.
         /// </summary>
         public bool ListKey() {
 
@@ -37,14 +38,20 @@ namespace WELVAVEX.Planillas
                 var i = new TRegHorario();
                 var query = new TQuery(_Transaccion.Conexion);
 
-                query.Selected(new TField("A", "HorarioID"));
-                query.Selected(new TField("A", "Descripcion"));
-                query.Selected(new TField("A", "UsuarioModifica"));
-                query.Selected(new TField("A", "Activo"));
+                query.Selected(new TField("A", "Empresa"));
+                query.Selected(new TField("A", "Empleado"));
+                query.Selected(new TField("A", "Justificacion"));
+                query.Selected(new TField("A", "JustificacionID"));
+                query.Selected(new TField("A", "JustificacionDetalleID"));
+                query.Selected(new TField("A", "Estado"));
+                query.Selected(new TField("A", "HorasLaborables"));
+                query.Selected(new TField("A", "HorasLaboradas"));
+                query.Selected(new TField("A", "FechaMarca"));
+                query.Selected(new TField("A", "Dia"));
 
-                query.From(new TFrom( "PLMarca_Horario_Encabezado", "A", true));
+                query.From(new TFrom( "PLMarca_Justificacion_Horario_Detalle", "A", true));
 
-                query.Where((new TField("A", "TipoJornada")), OperadoresFiltros.Igual, (new TValue(Cols.Empresa)));
+                query.Where((new TField("A", "Empresa")), OperadoresFiltros.Igual, (new TValue(Cols.Empresa)));
 
                 // An empty result is reported separately from a failed query, but both return
                 // false, so callers cannot tell them apart by the return value alone.
@@ -264,25 +271,29 @@ namespace WELVAVEX.Planillas
         }
 
         /// <summary>
-        /// Loads every schedule header with no filter and appends one mapped record per row to
-        /// ColsList. An empty table returns false, with no message logged.
+        /// Loads every justification detail line with no filter into ColsList, emptied first, one
+        /// mapped record per row. An empty table returns false, with no message logged.
         /// </summary>
         public bool Listar()
         {
             try
             {
+                ColsList.Clear();
                 var i = new List<TRegHorario> ();
                 var query = new TQuery(_Transaccion.Conexion);
 
                 query.Selected(new TField("A", "Empresa"));
+                query.Selected(new TField("A", "Empleado"));
+                query.Selected(new TField("A", "Justificacion"));
+                query.Selected(new TField("A", "JustificacionID"));
+                query.Selected(new TField("A", "JustificacionDetalleID"));
+                query.Selected(new TField("A", "Estado"));
+                query.Selected(new TField("A", "HorasLaborables"));
+                query.Selected(new TField("A", "HorasLaboradas"));
+                query.Selected(new TField("A", "FechaMarca"));
+                query.Selected(new TField("A", "Dia"));
 
-                query.Selected(new TField("A", "HorarioID"));
-                query.Selected(new TField("A", "Descripcion"));
-                query.Selected(new TField("A", "UsuarioModifica"));
-                query.Selected(new TField("A", "FechaActualizacion"));
-                query.Selected(new TField("A", "Activo"));
-
-                query.From(new TFrom("PLMarca_Horario_Encabezado", "A", true));
+                query.From(new TFrom("PLMarca_Justificacion_Horario_Detalle", "A", true));
 
                
 
@@ -368,8 +379,8 @@ namespace WELVAVEX.Planillas
         #region "Privados"
 
         /// <summary>
-        /// Appends to ColsList without emptying it first, so repeated loads add to what is already
-        /// there. Because Record_Col reassigns Cols, Cols ends up holding the last row.
+        /// Appends to ColsList, which Listar empties first. Because Record_Col reassigns Cols, Cols
+        /// ends up holding the last row.
         /// </summary>
         private void Record_Load_List()
         {

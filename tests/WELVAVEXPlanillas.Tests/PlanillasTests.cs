@@ -412,5 +412,46 @@ namespace WELVAVEX.Planillas.Tests
             Assert.True(vExcepciones.Listar(new ParamFilter { Empresa = 2698, Mes = 12 }), vExcepciones.MsgError);
             Assert.Equal(new[] { 12 }, vExcepciones.ColsList.Select(c => c.Mes));
         }
+
+        static void JustificacionDetalle_Nuevo(Acceso_Generico pConexion)
+        {
+            var vBorrar = new TDelete(pConexion) { Table = "PLMarca_Justificacion_Horario_Detalle" };
+            vBorrar.Where(new TField("Empresa"), OperadoresFiltros.Igual, new TValue(2698));
+            Assert.True(vBorrar.Execute(), vBorrar.MSG_Error);
+            var vDetalle = new THorarioMarcasJustificacionDeta(pConexion);
+            vDetalle.ColsList.Add(new TRegHorarioMarcasJustificacionDeta { Empresa = 2698, Empleado = 26981, JustificacionDetalleID = 1, Semana = 23, Dia = "Lunes", FechaMarca = new DateTime(2024, 6, 3), Estado = "P", HorasLaborables = 8, HorasLaboradas = 6, Justificacion = "Cita medica" });
+            Assert.True(vDetalle.Guardar(98), vDetalle.MsgError);
+        }
+
+        // A justification line that is stored is found by ListKey, with its own values.
+        [Fact]
+        public void HorarioMarcasJustificacionDeta_ListKey_LeeLaLineaGuardada()
+        {
+            var vConexion = Conexion();
+            JustificacionDetalle_Nuevo(vConexion);
+
+            var vDetalle = new THorarioMarcasJustificacionDeta(vConexion);
+            vDetalle.Cols.Empresa = 2698;
+            Assert.True(vDetalle.ListKey(), vDetalle.MsgError);
+            Assert.Equal(26981, vDetalle.Cols.Empleado);
+            Assert.Equal(98, vDetalle.Cols.JustificacionID);
+            Assert.Equal("Lunes", vDetalle.Cols.Dia);
+            Assert.Equal(6, vDetalle.Cols.HorasLaboradas);
+        }
+
+        // Listing the justification lines twice on one instance gives each line once.
+        [Fact]
+        public void HorarioMarcasJustificacionDeta_ListarDosVeces_NoDuplica()
+        {
+            var vConexion = Conexion();
+            JustificacionDetalle_Nuevo(vConexion);
+
+            var vDetalle = new THorarioMarcasJustificacionDeta(vConexion);
+            Assert.True(vDetalle.Listar(), vDetalle.MsgError);
+            int vLineas = vDetalle.ColsList.Count;
+            Assert.True(vDetalle.Listar(), vDetalle.MsgError);
+            Assert.Equal(vLineas, vDetalle.ColsList.Count);
+            Assert.Single(vDetalle.ColsList, c => c.Empresa == 2698);
+        }
     }
 }
