@@ -205,6 +205,10 @@ Public Class TSegMenuFavoritos
 
     Public Function Guardar_Favoritos(pDatos As DataTable) As Boolean
         Try
+            ' The delete and the inserts share one transaction, so a failure leaves the earlier
+            ' favourites in place.
+            _Transaccion.BeginTransaction()
+            _MsgError = ""
             ' The first row's Usuario_Id decides whose favourites are replaced. An empty table
             ' fails here and returns False before anything is deleted.
             _Cols.Usuario_Id = pDatos.Rows(0)("Usuario_Id")
@@ -217,11 +221,14 @@ Public Class TSegMenuFavoritos
                 ' itself holds.
                 InsertarFavorito(fila)
             Next
-            ' Errors inside the delete and insert steps are caught there and only logged through
-            ' MENSAJES, so they do not change this result.
+            ' Errors inside the delete and insert steps are caught and logged there and leave
+            ' their text in _MsgError, which rolls the whole save back.
+            If _MsgError <> "" Then Throw New Exception(_MsgError)
+            _Transaccion.Commit()
             Return True
         Catch ex As Exception
             _MsgError = ex.Message
+            _Transaccion.RollBack()
             Return False
         End Try
     End Function
@@ -251,9 +258,13 @@ Public Class TSegMenuFavoritos
             s.Table = "Seg_Menu_Favoritos"
             ' The filter is on Usuario_Id alone, so favourites in every module are cleared.
             s.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            If Not s.Execute Then MENSAJES.Save_Msg(Me, s.MSG_Error, "BorrarFavoritos")
+            If Not s.Execute Then
+                MENSAJES.Save_Msg(Me, s.MSG_Error, "BorrarFavoritos")
+                _MsgError = s.MSG_Error
+            End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
         End Try
 
     End Sub
@@ -274,9 +285,11 @@ Public Class TSegMenuFavoritos
             s.Into("Menu_Fec_Actualizacion", New TValue(Now))
             If Not s.Execute Then
                 MENSAJES.Save_Msg(Me, s.MSG_Error, "InsertarFavorito")
+                _MsgError = s.MSG_Error
             End If
         Catch ex As Exception
             MENSAJES.Save_Msg(Me, ex.Message, ex.Source)
+            _MsgError = ex.Message
         End Try
 
     End Sub
