@@ -195,11 +195,14 @@ Public Class TSegBitacoraValidacionOpcion
             lQuery.Selected(New TField("A", "Suc_id"))
             lQuery.Selected(New TField("A", "Caja_id"))
             lQuery.From(New TFrom("Seg_Bitacora_Validacion_Opcion", "A", True))
-            lQuery.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Modulo_Id))
-            lQuery.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Menu_Id))
-            lQuery.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Opcion_Id))
-            lQuery.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(_Cols.Usuario_Id))
-            lQuery.Where(New TField("A", "Bitacora_Fecha_Validacion"), OperadoresFiltros.Igual, New TValue(_Cols.Fecha_Validacion))
+            ' The entries of one option and user from Param, validated from FechaDesde to
+            ' FechaHasta, both bounds inclusive.
+            lQuery.Where(New TField("A", "Modulo_Id"), OperadoresFiltros.Igual, New TValue(Param.Modulo))
+            lQuery.Where(New TField("A", "Menu_Id"), OperadoresFiltros.Igual, New TValue(Param.Menu))
+            lQuery.Where(New TField("A", "Opcion_Id"), OperadoresFiltros.Igual, New TValue(Param.Opcion_id))
+            lQuery.Where(New TField("A", "Usuario_Id"), OperadoresFiltros.Igual, New TValue(Param.Usuario))
+            lQuery.Where(New TField("A", "Bitacora_Fecha_Validacion"), OperadoresFiltros.MayorOIgual, New TValue(Param.FechaDesde))
+            lQuery.Where(New TField("A", "Bitacora_Fecha_Validacion"), OperadoresFiltros.MenorOIgual, New TValue(Param.FechaHasta))
 
             If lQuery.Open Then
                 ' An empty result still returns True. _Eof is the only signal that nothing

@@ -50,4 +50,29 @@ Public Class SeguridadTablasTests
         Assert.True(q.Open(), q.MSG_Error)
         Assert.Equal({9894}, q.Data.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("Menu_Id"))).ToArray())
     End Sub
+
+    ' A filter by option and user lists each of that user's entries, not only the one Col points at.
+    <Fact>
+    Public Sub BitacoraValidacionOpcion_List_DevuelveLasEntradasDelFiltro()
+        Dim borrar As New TDelete(Conexion()) With {.Table = "Seg_Bitacora_Validacion_Opcion"}
+        borrar.Where(New TField("Usuario_Id"), OperadoresFiltros.Igual, New TValue(9895))
+        Assert.True(borrar.Execute(), borrar.MSG_Error)
+        Dim bitacora As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Conexion())
+        For Each documento In {1L, 2L}
+            Dim entrada As New TRegSegBitacoraValidacionOpcion
+            entrada.Initialize()
+            entrada.Modulo_Id = 1
+            entrada.Menu_Id = 9895
+            entrada.Opcion_Id = 1
+            entrada.Usuario_Id = 9895
+            entrada.Documento = documento
+            bitacora.Col = entrada
+            Assert.True(bitacora.Insert(), bitacora.MSG_Error)
+        Next
+
+        Dim lista As New WELVAVEX.Seguridad.TSegBitacoraValidacionOpcion(Conexion())
+        Dim filtro As New ParamFilter With {.Modulo = 1, .Menu = 9895, .Opcion_id = 1, .Usuario = 9895, .FechaDesde = Today.AddDays(-1), .FechaHasta = Now.AddDays(1)}
+        Assert.True(lista.List(filtro), lista.MSG_Error)
+        Assert.Equal(2, lista.Data.Tables(0).Rows.Count)
+    End Sub
 End Class
