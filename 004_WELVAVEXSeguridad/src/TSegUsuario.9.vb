@@ -234,7 +234,7 @@ Partial Public Class TSegUsuario
 
     ''' <summary>
     ''' Same row mapping as Lista, but read from the stored procedure Lista_Usuario_x_Rol_Multiple.
-    ''' The table is also added to _Data without clearing it first.
+    ''' _Data is cleared before the table is added, so it holds only this call's result.
     ''' </summary>
     Public Function Lista_x_Roles(ByVal pNivel_Padre As Integer, ByVal pRolPadre As Integer) As List(Of WELVAVEX.AccesoTablas.TRegSegUsuario)
         Try
@@ -250,9 +250,9 @@ Partial Public Class TSegUsuario
             SP.Param(New TValue(pNivel_Padre), TTipoParamSP.Input)
             SP.SpName = "Lista_Usuario_x_Rol_Multiple"
             If SP.Execute = False Then Throw New Exception(SP.MSG_Error)
-            ' DataSet table names must be unique. If _Data already holds a table named "Lista",
-            ' Add throws and the catch returns Nothing.
+            ' DataSet table names must be unique, so an earlier "Lista" is cleared before the Add.
             SP.Data.TableName = "Lista"
+            Clear()
             _Data.Tables.Add(SP.Data)
 
             For Each Row As DataRow In SP.Data.Rows

@@ -75,4 +75,12 @@ Public Class SeguridadTablasTests
         Assert.True(lista.List(filtro), lista.MSG_Error)
         Assert.Equal(2, lista.Data.Tables(0).Rows.Count)
     End Sub
+
+    ' Listing the users of the roles twice on one instance gives the list both times.
+    <Fact>
+    Public Sub UsuarioListaXRoles_DosVecesEnUnaInstancia_DevuelveLaLista()
+        Dim usuario As New WELVAVEX.Seguridad.TSegUsuario(Conexion())
+        Assert.NotNull(usuario.Lista_x_Roles(7, 0))
+        Assert.NotNull(usuario.Lista_x_Roles(7, 0))
+    End Sub
 End Class
